@@ -1,0 +1,13 @@
+Imports System
+Imports System.Runtime.InteropServices
+
+
+<Guid("14B71C48-4FAA-494E-9317-13D9FC2AEECF")>
+Public Enum enuKeyMasks
+    ''' <summary>
+    ''' Each mask is a distinct bit, so masks combine with Or: Shift plus Ctrl is 3.
+    ''' </summary>
+    enuShiftMask = 1
+    enuCtrlMask = 2
+    enuAltMask = 4
+End Enum

@@ -1,0 +1,28 @@
+Imports System
+Imports System.Runtime.InteropServices
+
+
+''' <summary>
+''' Purpose: Application modes
+''' </summary>
+<Guid("51C281AA-3A0D-4762-9CDF-777AB8B0F33C")>
+Public Enum enuMode
+    'All coding will default to AUTO_MODE regardless of what the actual entry mode is.
+    STARTUP_MODE = 0 'default value only in case it gets set incorrectly.
+    ''' <summary>
+    ''' Numbered by position, from REAL_MODE 1 to HOT_STRATEGY_FINDER_MODE 11; inserting a mode
+    ''' renumbers every later one.
+    ''' </summary>
+    REAL_MODE
+    LAB_MODE
+    GAME_MODE
+    AUTO_MODE
+    WELCOME_MODE
+    MARKET_MODE
+    SIGNALS_MODE
+    TRADES_MODE
+    REMOTE_MODE
+    SIMULATION_MODE
+
+    HOT_STRATEGY_FINDER_MODE
+End Enum

@@ -1,0 +1,23 @@
+Imports System.Runtime.InteropServices
+
+<Guid("CD0DD8B5-7333-4619-8E5A-D1F7327C7392")>
+Public Enum enuSymbolType
+   enuSymbolTypeInvalid = -1
+   ''' <summary>
+   ''' Stock is 1 and the rest follow up to 14, so no member is 0.
+   ''' </summary>
+   enuSymbolTypeStock = 1
+   enuSymbolTypeGroup
+   enuSymbolTypeIndex
+   enuSymbolTypeStockSpread
+   enuSymbolTypeCommodity
+   enuSymbolTypeFuture
+   enuSymbolTypeFutureSpread
+   enuSymbolTypeFund
+   enuSymbolTypeComposite
+   enuSymbolTypeOption
+   enuSymbolTypeForex
+   enuSymbolTypeForexBase
+   enuSymbolTypeOptionableEquity
+   enuSymbolTypeOptionableEquityV2
+End Enum

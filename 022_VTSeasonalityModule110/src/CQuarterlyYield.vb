@@ -1,0 +1,141 @@
+''' <summary>
+''' Quarterly average seasonal returns, as one value per bar plus a seasonal graph.
+''' </summary>
+Public Class CQuarterlyYield
+    Inherits ZenveLor.CIndicatorBase
+
+    '**************************************************************
+    '   Local/Private Variables
+    '**************************************************************
+   Private moGraph As CGraphSeasonal
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Dim sErr As String = String.Empty
+
+        Try
+
+            ' Parameter 0 is the start year and parameter 1 the end year, covering 1 January to 31
+            ' December.
+            If (Me.mafParamValue(1) < Me.mafParamValue(0)) Then
+                sErrorDescription = "End year cannot be before the start year."
+                Exit Function
+            End If
+
+            ' A nonzero parameter 2 requires the symbol. PlotIndicator rejects an empty symbol
+            ' whatever this flag is.
+            If (Me.mafParamValue(2) <> 0) Then
+            If (Me.masParamValueString(0).Trim.Length = 0) Then
+                sErrorDescription = "Please enter a valid reference symbol from the focus list."
+                Exit Function
+            End If
+        End If
+
+            ValidParameters = True
+
+        Catch ex As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErr)
+            ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
+        End Try
+    End Function
+
+    Public Overrides Function GetEntryFilterData(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean) As Boolean
+        Dim sErr As String = String.Empty
+        Dim i As Integer
+
+        Try
+            bSeperateArrays = False
+
+
+            If PlotIndicator(oDP, afLongIndicator, oIndicators, Nothing, False) = False Then Exit Function
+
+            'trasform to percentage before returning data.
+            For i = 0 To afLongIndicator.Length - 1
+                ' Scales to percent. For example, 0.025 becomes 2.5. Scaling happens before
+                ' sharing, so both sides see percent values.
+                afLongIndicator(i) = afLongIndicator(i) * 100I
+            Next i
+            afShortIndicator = afLongIndicator
+
+            GetEntryFilterData = True
+
+        Catch ex As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErr)
+            ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
+        End Try
+    End Function
+
+    Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotExBase, ByVal oSignals As ZenveLor.CVoteLineBase)
+        Dim sErr As String = String.Empty
+        Dim afPlot() As Single
+
+        Try
+            PlotIndicator(oDP, afPlot, oIndicators, oPlot, True)
+
+      Catch ex As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErr)
+         ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
+      End Try
+    End Sub
+
+    ''' <summary>
+    ''' This method has no Try block, so exceptions propagate. It is called with oPlot Nothing when
+    ''' bPlot is False.
+    ''' </summary>
+    Private Function PlotIndicator(ByVal oDP As ZenveLor.CNSDPBase, ByRef afSeasonality() As Single, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase, ByVal bPlot As Boolean) As Boolean
+        Dim i As Integer
+        Dim adtDateList() As Date
+        Dim afMonthlySeasonality() As Single
+        Dim oPlotFF As ZenveLor.CSystemPlotExBase
+      Dim oSeasonalityModule As CyraLia.CSeasonalityModule = VelnoMex.modUtilityMain.goGlobals.goSeasonalityModule
+
+      ' Plot passes a CSystemPlotExBase, so this narrowing succeeds. Nothing from
+      ' GetEntryFilterData stays Nothing.
+      oPlotFF = oPlot
+
+
+            '   Check for valid data
+            If oDP.NumRec < 0 Then Exit Function
+            If oDP.Periodicity <> ZenveLor.enuPeriodicity.Daily Then Exit Function
+            If oDP.Compression <> 1 Then Exit Function
+            If (Me.masParamValueString(0).Trim.Length = 0) Then Exit Function
+            If CInt(Me.mafParamValue(1)) < CInt(Me.mafParamValue(0)) Then Exit Function
+
+            ' The year Singles convert to Integer for Date. The result is indexed by calendar
+            ' month 1 to 12, so it needs index 12.
+            If CyraLia.CSeasonalityModule.indMonthlySeasonality(oDP, CyraLia.CSeasonalityModule.enuSeasonalityStats.AvgQuarterly, New Date(Me.mafParamValue(0), 1, 1), New Date(Me.mafParamValue(1), 12, 31), Me.mafParamValue(2), Me.masParamValueString(0), ZenveLor.enuSeasonalityPeriodicity.Quarterly, afMonthlySeasonality) = False Then Exit Function
+
+
+            ReDim afSeasonality(0 To (oDP.NumRec - 1))
+
+            adtDateList = oDP.ArrDate
+
+            For i = 0 To (oDP.NumRec - 1)
+                ' Every bar in the same month gets the same value. For example, all March bars
+                ' read index 3.
+                afSeasonality(i) = afMonthlySeasonality(adtDateList(i).Month)
+            Next i
+
+            If bPlot Then
+
+                ' A graph that is no longer initialized is dropped, so a new one is built and
+                ' added below.
+                If moGraph IsNot Nothing AndAlso Not moGraph.Initialized Then moGraph = Nothing
+
+                If moGraph Is Nothing Then
+               ' A PlotArea of -1 gets a new area tagged QSEA. An existing area is reused.
+               If oPlotFF.PlotArea = -1 Then
+                  oPlotFF.PlotArea = oPlotFF.GraphManager.OTPicture.GetPlotArea("QSEA", ZenveLor.enuPlotType.Indicator)
+               End If
+                    ' The graph receives the per-month table, not the per-bar array.
+                    moGraph = New CGraphSeasonal(True, oPlotFF.PlotArea, manLineColor(0), Me.DisplayCaption)
+                    moGraph.SetData(afMonthlySeasonality)
+                    oPlotFF.AddGraph(moGraph, oPlotFF.PlotArea)
+                Else
+                    ' A reused graph only gets new data. Colour and caption stay as they were at
+                    ' creation.
+                    moGraph.SetData(afMonthlySeasonality)
+                End If
+
+            End If
+
+            Return True
+
+    End Function
+End Class

@@ -1,0 +1,7 @@
+Imports ZenveLor
+
+Partial Public Class CDFuncCollection
+    Inherits ZenveLor.CDFuncCollectionBase
+
+
+End Class

@@ -1,0 +1,244 @@
+Imports ZenveLor
+Imports VTIndi110
+
+
+'********************************************************************************
+'Class:         CSystemULTOTLB
+'
+'Description:   Create signals for the Ultimate Oscillator
+'
+'Changes:       None
+'********************************************************************************
+Public Class CSystemULTOTLB
+    Inherits CSystemBase
+
+    ''' <summary>
+    ''' Offset of this system's own values in ParameterValue. The short threshold is read at
+    ''' mnSystemParms + 0 and the long threshold at mnSystemParms + 1.
+    ''' </summary>
+    Private mnSystemParms As Integer
+    ''' <summary>
+    ''' Line index handed to PlotPivots as both of its line arguments.
+    ''' </summary>
+    Private mnSystemLines As Integer
+
+    Private mnNumSystemParms As Integer
+    Private mnNumSystemLines As Integer
+
+    ''' <summary>
+    ''' Of these constants only the centre value of 50 is passed on, to FilterSignals.
+    ''' </summary>
+    Private Const mfLOWEST_VALUE As Single = 20
+    Private Const mfCENTER_VALUE As Single = 50
+    Private Const mfHIGHEST_VALUE As Single = 80
+    Private Const mfINCREMENT_VALUE As Single = 10
+
+    ''' <summary>
+    ''' The default short and long thresholds both sit on the centre line.
+    ''' </summary>
+    Private Const mfSHORT_ABOVE = 50.0!
+    Private Const mfLONG_BELOW = 50.0!
+
+    '*******************************************************************
+    'Dimension your plottable objects
+    Private moInd As CUltimateOscillator
+    ''' <summary>
+    ''' Trendline pattern object that goes with moInd through RunSignals, PlotSignals and the pivot
+    ''' plot.
+    ''' </summary>
+    Private moTrendlines As CPatternTrendlines
+
+
+    Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, _
+        ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+
+        Dim fShortAbove As Single
+        Dim fLongBelow As Single
+        Dim sNativeError As String = String.Empty
+
+        Dim lNumRec As Integer
+
+        ' Holds the oscillator. Signals are derived, filtered and recorded against this one array.
+        Dim afIndicator() As Single
+
+        Dim afSignals() As CPatternBase.TypePatternResult
+        Const bMANUAL As Boolean = False
+        ' FilterSignals is always called with bFILTER set to True, so every signal passes through
+        ' the threshold filter before it is recorded.
+        Const bFILTER As Boolean = True
+
+        ' Parameters must be written back before the three periods are read. Otherwise moInd would
+        ' supply values that differ from the plottable object's settings.
+        Try
+
+            'update...
+            WriteParametersBack(Me, moInd, moTrendlines)
+
+            'Retrieve our INS specific parameter values from the Param object
+            'Use the appropriate data type as declared above.
+            Dim lPeriod1 As Integer = CInt(moInd.ParameterValue(0))
+            Dim lPeriod2 As Integer = CInt(moInd.ParameterValue(1))
+            Dim lPeriod3 As Integer = CInt(moInd.ParameterValue(2))
+
+            'Get our restrictions (upper and lower limits of the signal line)
+            'Use the appropriate data type
+            Dim fShortThreshold As Single = ParameterValue(mnSystemParms + 0)
+            ' The thresholds come from this system's parameters and are used only by
+            ' FilterSignals. The oscillator is computed over the whole series from record 0, so
+            ' bars at nStartRec have full history. Only RunSignals and FilterSignals use
+            ' nStartRec..nEndRec. If indUltimateOscillator returns False, nothing is recorded.
+            Dim fLongThreshold As Single = ParameterValue(mnSystemParms + 1)
+
+            '*******************************************************************
+            'Add the necessary indicators to the indicator object
+            '*******************************************************************
+            If oIndicators.indUltimateOscillator(0, oDP.NumRec, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, _
+                lPeriod1, lPeriod2, lPeriod3, afIndicator) Then
+
+                '*******************************************************************
+                'Call RunSignals with it's usual parameters.  Be sure you 're-set'
+                'things to the calling routine believes will not change
+                '*******************************************************************
+
+                afSignals = RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, moTrendlines, moInd, afIndicator)
+
+                '*******************************************************************
+                'Filter the signals
+                '*******************************************************************
+                afSignals = FilterSignals(nStartRec, nEndRec, fShortThreshold, fLongThreshold, mfCENTER_VALUE, bFILTER, oDP, afIndicator, afSignals)
+
+                '*******************************************************************
+                'Record the signals for this system
+                '*******************************************************************
+                RecordSignals(afSignals, oDP, oSignals, afIndicator)
+
+            End If
+
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError)
+            ' sNativeError was filled in the When filter, which runs before the stack unwinds.
+            ' Exceptions the filter rejects are not logged here and reach the caller.
+            LogError(ex, Err.Number, Err.Description, _
+                ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Recomputes the oscillator over the whole series, records signals for every record, then
+    ''' draws the indicator and the signals. Parameters and line settings are written back first so
+    ''' the drawing matches the current settings.
+    ''' </summary>
+    Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
+        ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+
+        Dim nEndPoint As Integer
+        Dim fShortAbove As Single
+        Dim fLongBelow As Single
+        Dim sNativeError As String = String.Empty
+
+        Dim lNumRec As Integer
+
+        Dim afIndicator() As Single
+        Dim afMinValue() As Single
+        Dim afMaxValue() As Single
+
+        Dim afSignals() As CPatternBase.TypePatternResult
+        Const bMANUAL As Boolean = False
+        Const bFILTER As Boolean = True
+        Const bSHOW_PATTERNS As Boolean = False
+
+        Try
+
+            'make sure the Indicator is up to date with the Plottable object
+            WriteParametersBack(Me, moInd, moTrendlines)
+
+            'same with the line settings
+            WriteLinesBack(Me, moInd, moTrendlines)
+
+            'Retrieve our INS specific parameter values from the Param object
+            'Use the appropriate data type as declared above.
+            Dim lPeriod1 As Integer = CInt(moInd.ParameterValue(0))
+            Dim lPeriod2 As Integer = CInt(moInd.ParameterValue(1))
+            Dim lPeriod3 As Integer = CInt(moInd.ParameterValue(2))
+
+            'Get our model parameters directly (that is, not from the Param object)
+            Dim fShortThreshold As Single = ParameterValue(mnSystemParms + 0)
+            Dim fLongThreshold As Single = ParameterValue(mnSystemParms + 1)
+
+            'Since this ENS expects the user to have properly set the parameters,
+            'do some initial validation
+            If (moInd.ParameterValue(0) <= 0 Or moInd.ParameterValue(0) > oDP.NumRec) Then Exit Sub
+
+            ' The first period must lie in 1..NumRec, as checked just above, and the series must
+            ' hold records; otherwise nothing is plotted.
+            lNumRec = oDP.NumRec
+            If lNumRec <= 0 Then Exit Sub
+
+            '*******************************************************************
+            'Add the necessary indicators to the indicator object
+            '*******************************************************************
+            If oIndicators.indUltimateOscillator(0, oDP.NumRec, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, _
+                lPeriod1, lPeriod2, lPeriod3, afIndicator) Then
+
+                'get the max/min
+                afMinValue = afIndicator
+                ' Both scale arrays refer to afIndicator itself, so the plot scale comes straight
+                ' from the oscillator values.
+                afMaxValue = afIndicator
+
+                '*******************************************************************
+                'Call RunSignals with it's usual parameters.  Be sure you 're-set'
+                'things to the calling routine believes will not change
+                '*******************************************************************
+                afSignals = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, _
+                    oPlot, True, moTrendlines, moInd, afIndicator)
+
+                '*******************************************************************
+                'Filter the signals
+                '*******************************************************************
+                afSignals = FilterSignals(0, oDP.NumRec - 1, _
+                    fShortThreshold, fLongThreshold, mfCENTER_VALUE, bFILTER, oDP, afIndicator, afSignals)
+
+                '*******************************************************************
+                'Record the signals for this system
+                '*******************************************************************
+                RecordSignals(afSignals, oDP, oSignals, afIndicator)
+
+                ' Signals above covered records 0 to NumRec - 1. The indicator is drawn before
+                ' PlotSignals places them.
+                moInd.Plot(oDP, oIndicators, oPlot, Nothing)
+
+                '*******************************************************************
+                'Plot the system.  If our ENS requires a user to include an indicator
+                '   call it here with something like:
+                '   call oIndi.Plot(rArrData, lNumRecs, lWidth, oPlot, lShift)
+                'Otherwise, just call the default PlotSystem routine directly
+                '*******************************************************************
+                PlotSignals(afSignals, oDP, oSignals, oIndicators, _
+                    oPlot, True, moTrendlines, moInd, afIndicator, afMinValue, afMaxValue, False)
+
+                '************************************************************************************
+                'Call to plot any trend-lines
+                '   Pass in the raw plot array along with the zero scaling.  Notice also that it is
+                '   possible to only want to plot either the support or resistance lines.  Here, we
+                '   plot both.
+                '************************************************************************************
+                If bSHOW_PATTERNS Then
+                    ' bSHOW_PATTERNS is a False constant, so pivots are not drawn. Set to True,
+                    ' this draws pivots of afIndicator using the pivot term in the trendline
+                    ' object's first parameter.
+                    PlotPivots(afIndicator, CType(Me.moTrendlines.ParameterValue(0), CTrendline.enuPivotTerms), _
+                        Me.mnSystemLines, Me.mnSystemLines, _
+                        oPlot, oDP, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, afMinValue, afMaxValue, _
+                        oIndicators)
+                End If
+            End If
+
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError)
+            ' Same native-exception logging as in CreateSignals.
+            LogError(ex, Err.Number, Err.Description, _
+                ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
+        End Try
+
+    End Sub
+End Class

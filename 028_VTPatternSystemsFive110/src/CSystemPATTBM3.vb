@@ -1,0 +1,118 @@
+Option Strict Off
+Option Explicit On
+
+Imports ZenveLor
+Imports System.Runtime.InteropServices
+Imports VTPatternEngine110
+Imports VTPatternsFour110
+
+
+''' <summary>
+''' Tops and bottoms system: it hands its own editable settings and line styles to a
+''' CPatternTopBottom detector.
+''' </summary>
+Public Class CSystemPATTBM3
+    Inherits CSystemBase
+
+    Dim moPattern As CPatternTopBottom
+
+    Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
+
+        Dim sNative As String = String.Empty
+        Try
+
+            Dim I As Integer
+            Dim j As Integer
+            Dim nParam As Integer
+
+            ' Line settings are copied index for index, so the pattern must accept every index
+            ' from 0 to NumLines - 1.
+            For I = 0 To Me.NumLines - 1
+                moPattern.LineColor(I) = Me.LineColor(I)
+                moPattern.LineStyle(I) = Me.LineStyle(I)
+                moPattern.LineWidth(I) = Me.LineWidth(I)
+            Next
+
+            nParam = 0
+            ' Only editable pattern parameters use up a system parameter, in order. If pattern
+            ' parameters 1 and 3 are editable, system parameters 0 and 1 feed them and the rest
+            ' keep their own values.
+            For j = 0 To moPattern.NumParameters - 1
+                If moPattern.ParameterEditable(j) Then
+                    If moPattern.ParameterType(j) = enuParamType.ParamString Then
+                        moPattern.ParameterValueString(j) = ParameterValueString(nParam)
+                    Else
+                        moPattern.ParameterValue(j) = Me.ParameterValue(nParam)
+                    End If
+                    nParam = nParam + 1
+                End If
+            Next
+
+            Dim result() As CPatternBase.TypePatternResult
+            ' Plotting always scans every record, 0 to NumRec - 1. The last system parameter fills
+            ' the slot CSystemPATTBM5 fills with ePower.
+            result = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, ParameterValue(NumParameters - 1), 0, 1000)
+
+            'Do the results plotting
+            PlotSignals(result, oDP, oSignals, oIndicators, oPlot, True, moPattern)
+
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+
+            ' The When filter runs before unwinding, while GetExceptionPointers is still valid. If
+            ' it returns False, the exception reaches the caller unlogged.
+            Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
+
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Repeats the forwarding so signals do not depend on CreatePlot having run first.
+    ''' </summary>
+    Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase)
+
+        Dim sNative As String = String.Empty
+        Try
+
+            Dim I As Integer
+            Dim nParam As Integer
+
+            nParam = 0
+            For I = 0 To moPattern.NumParameters - 1
+                If moPattern.ParameterEditable(I) Then
+                    If moPattern.ParameterType(I) = enuParamType.ParamString Then
+                        moPattern.ParameterValueString(I) = ParameterValueString(nParam)
+                    Else
+                        moPattern.ParameterValue(I) = ParameterValue(nParam)
+                    End If
+                    nParam = nParam + 1
+                End If
+            Next
+
+            Call RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, ParameterValue(NumParameters - 1), 0, 1000)
+
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+
+            Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
+
+        End Try
+
+    End Sub
+
+    Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
+
+        Dim sNative As String = String.Empty
+        Try
+            ' afMaxParam needs at least six entries. The Single is rounded half to even, so 4.5
+            ' gives 4. A logged failure returns 0.
+            Return afMaxParam(5)
+
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+
+            Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
+
+        End Try
+
+    End Function
+
+End Class

@@ -1,0 +1,283 @@
+Imports ZenveLor
+
+
+''' <summary>
+''' Shared converters between the platform's enums and the broker's codes. Each To method and its
+''' From partner use the same code table, so a code added on one side must be added on the other to
+''' keep round trips working.
+''' </summary>
+Public Class CTranscendUtils
+
+    ''' <summary>
+    ''' Enum values with no broker code become an empty string. SymbolTypeFromString maps that back
+    ''' to Unknown rather than to the original value.
+    ''' </summary>
+    Public Shared Function SymbolTypeToString(ByVal nSymbolType As enuSymbolType) As String
+        Dim sStatus As String = String.Empty
+
+        ' The When filter runs before the catch. If it returns False, the exception goes on to the
+        ' caller. If the exception is caught, the result was never assigned and the function
+        ' returns its type's default value, here Nothing.
+        Try
+            Select Case nSymbolType
+                Case enuSymbolType.FUTURE
+                    SymbolTypeToString = "FUT"
+                Case enuSymbolType.OPTION
+                    SymbolTypeToString = "OPT"
+                Case enuSymbolType.STOCK
+                    SymbolTypeToString = "CS"
+                Case Else
+                    SymbolTypeToString = ""
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' StrComp with CompareMethod.Text ignores case, so "fut" and "FUT" both map to FUTURE. A
+    ''' Nothing argument compares as an empty string and falls to Unknown.
+    ''' </summary>
+    Public Shared Function SymbolTypeFromString(ByVal sSecurityType As String) As enuSymbolType
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case True
+                Case StrComp(sSecurityType, "FUT", CompareMethod.Text) = 0
+                    SymbolTypeFromString = enuSymbolType.FUTURE
+                Case StrComp(sSecurityType, "OPT", CompareMethod.Text) = 0
+                    SymbolTypeFromString = enuSymbolType.OPTION
+                Case StrComp(sSecurityType, "CS", CompareMethod.Text) = 0
+                    SymbolTypeFromString = enuSymbolType.STOCK
+                Case Else
+                    SymbolTypeFromString = enuSymbolType.Unknown
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' COVER and SHORT are the broker's words for buy to cover and sell short. Any other action,
+    ''' including OA_NONE, becomes an empty string.
+    ''' </summary>
+    Public Shared Function OrderActionToString(ByVal nOrderAction As IOrder.enuOrderAction) As String
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case nOrderAction
+                Case IOrder.enuOrderAction.OA_BUY
+                    OrderActionToString = "BUY"
+                Case IOrder.enuOrderAction.OA_BUY_TO_COVER
+                    OrderActionToString = "COVER"
+                Case IOrder.enuOrderAction.OA_SELL
+                    OrderActionToString = "SELL"
+                Case IOrder.enuOrderAction.OA_SELL_SHORT
+                    OrderActionToString = "SHORT"
+                Case Else
+                    OrderActionToString = ""
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Text that is not one of the four words, including an empty string, gives OA_NONE.
+    ''' </summary>
+    Public Shared Function OrderActionFromString(ByVal sOrderDirection As String) As IOrder.enuOrderAction
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case True
+                Case StrComp(sOrderDirection, "BUY", CompareMethod.Text) = 0
+                    OrderActionFromString = IOrder.enuOrderAction.OA_BUY
+                Case StrComp(sOrderDirection, "COVER", CompareMethod.Text) = 0
+                    OrderActionFromString = IOrder.enuOrderAction.OA_BUY_TO_COVER
+                Case StrComp(sOrderDirection, "SELL", CompareMethod.Text) = 0
+                    OrderActionFromString = IOrder.enuOrderAction.OA_SELL
+                Case StrComp(sOrderDirection, "SHORT", CompareMethod.Text) = 0
+                    OrderActionFromString = IOrder.enuOrderAction.OA_SELL_SHORT
+                Case Else
+                    OrderActionFromString = IOrder.enuOrderAction.OA_NONE
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Order types with no broker code are sent as a single space. OrderTypeFromChar turns a space
+    ''' back into OT_NONE, not the original type.
+    ''' </summary>
+    Public Shared Function OrderTypeToChar(ByVal nOrderType As IOrder.enuOrderType) As Char
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case nOrderType
+                Case IOrder.enuOrderType.OT_LMT
+                    OrderTypeToChar = "1"
+                Case IOrder.enuOrderType.OT_MOO
+                    OrderTypeToChar = "Z"
+                Case IOrder.enuOrderType.OT_MARKET
+                    OrderTypeToChar = "2"
+                Case IOrder.enuOrderType.OT_TRAILING_STOP
+                    OrderTypeToChar = "Y"
+                Case IOrder.enuOrderType.OT_STOP
+                    OrderTypeToChar = "3"
+                Case IOrder.enuOrderType.OT_STOP_LIMIT
+                    OrderTypeToChar = "4"
+                Case IOrder.enuOrderType.OT_MOC
+                    OrderTypeToChar = "5"
+                Case IOrder.enuOrderType.OT_PEG_MRKT
+                    OrderTypeToChar = "B"
+                Case Else
+                    OrderTypeToChar = " "
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The Char is widened to a one-character string for StrComp. The text compare makes "y" and
+    ''' "z" match the same as "Y" and "Z".
+    ''' </summary>
+    Public Shared Function OrderTypeFromChar(ByVal sOrderType As Char) As IOrder.enuOrderType
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case True
+                Case StrComp(sOrderType, "1", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_LMT
+                Case StrComp(sOrderType, "Z", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_MOO
+                Case StrComp(sOrderType, "2", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_MARKET
+                Case StrComp(sOrderType, "Y", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_TRAILING_STOP
+                Case StrComp(sOrderType, "3", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_STOP
+                Case StrComp(sOrderType, "4", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_STOP_LIMIT
+                Case StrComp(sOrderType, "5", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_MOC
+                Case StrComp(sOrderType, "B", CompareMethod.Text) = 0
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_PEG_MRKT
+                Case Else
+                    OrderTypeFromChar = IOrder.enuOrderType.OT_NONE
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' The codes are not in enum order: IOC is "3" and fill or kill is "2". Other values, such as
+    ''' DAY_PLUS or DAY_NB, are sent as a space.
+    ''' </summary>
+    Public Shared Function OrderTIFToChar(ByVal nOrderTIF As IOrder.enuTimeInForce) As Char
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case nOrderTIF
+                Case IOrder.enuTimeInForce.TIME_FORCE_DAY
+                    OrderTIFToChar = "0"
+                Case IOrder.enuTimeInForce.TIME_FORCE_GTC
+                    OrderTIFToChar = "1"
+                Case IOrder.enuTimeInForce.TIME_FORCE_IOC
+                    OrderTIFToChar = "3"
+                Case IOrder.enuTimeInForce.TIME_FORCE_FILL_OR_KILL
+                    OrderTIFToChar = "2"
+                Case Else
+                    OrderTIFToChar = " "
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' A space or any other unknown character gives TIME_FORCE_NONE.
+    ''' </summary>
+    Public Shared Function OrderTIFFromChar(ByVal sOrderTIF As Char) As IOrder.enuTimeInForce
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case True
+                Case StrComp(sOrderTIF, "0", CompareMethod.Text) = 0
+                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_DAY
+                Case StrComp(sOrderTIF, "1", CompareMethod.Text) = 0
+                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_GTC
+                Case StrComp(sOrderTIF, "3", CompareMethod.Text) = 0
+                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_IOC
+                Case StrComp(sOrderTIF, "2", CompareMethod.Text) = 0
+                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_FILL_OR_KILL
+                Case Else
+                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_NONE
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+    ''' <summary>
+    ''' Status codes map many to one: "0" and "5" both give OE_Filled, and "4" and "7" both give
+    ''' OE_Pending, so the original code cannot be recovered from the event. Codes not listed, such
+    ''' as "3", give OE_Nothing.
+    ''' </summary>
+    Public Shared Function OrderEventFromString(ByVal sOrderStatus As String) As IOrder.enuOrderEvent
+        Dim sStatus As String = String.Empty
+
+        Try
+            Select Case True
+                Case StrComp("0", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Filled
+                Case StrComp("1", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_PartiallyFilled
+                Case StrComp("2", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Canceled
+                Case StrComp("4", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Pending
+                Case StrComp("5", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Filled
+                Case StrComp("6", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Suspended
+                Case StrComp("7", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Pending
+                Case StrComp("8", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Rejected
+                ' Letter codes match in either case, so "a" also gives OE_Acknowledged.
+                Case StrComp("A", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Acknowledged
+                Case StrComp("E", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_PendingReplace
+                Case StrComp("S", sOrderStatus, CompareMethod.Text) = 0
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Replaced
+                Case Else
+                    OrderEventFromString = IOrder.enuOrderEvent.OE_Nothing
+            End Select
+
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        End Try
+
+    End Function
+
+End Class

@@ -1,0 +1,212 @@
+Option Explicit On
+Option Strict On
+
+Imports System.Runtime.InteropServices
+Imports ZenveLor
+
+''' <summary>
+''' Chart indicator that plots the Know Sure Thing line and supplies it as entry-filter data. The
+''' parameter slots follow the template block at the end of the class.
+''' </summary>
+Public Class CIndKnowSureThing
+   Inherits ZenveLor.CIndicatorBase
+   Private oIndicators2 As CIndicators2Lib
+
+   ''' <summary>
+   ''' Stops at the first parameter below 3, sets its message and returns False. The template lets
+   ''' each value go down to 1, so 1 and 2 can be chosen but are rejected here.
+   ''' </summary>
+   Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+      Dim sErrorString As String = String.Empty
+      Try
+         ' Slots 0 to 5 hold ROC 1 to ROC 4, SMA 1 and SMA 2, in template order.
+         If mafParamValue(0) < 3 Then
+            sErrorDescription = "ROC 1 must be greater than or equal " + _
+            "to three (3)."
+            Exit Function
+         End If
+         If mafParamValue(1) < 3 Then
+            sErrorDescription = "ROC 2 must be greater than or equal " + _
+            "to three (3)."
+            Exit Function
+         End If
+         If mafParamValue(2) < 3 Then
+            sErrorDescription = "ROC 3 must be greater than or equal " + _
+            "to three (3)."
+            Exit Function
+         End If
+         If mafParamValue(3) < 3 Then
+            sErrorDescription = "ROC 4 must be greater than or equal " + _
+            "to three (3)."
+            Exit Function
+         End If
+         If mafParamValue(4) < 3 Then
+            sErrorDescription = "SMA 1 must be greater than or equal " + _
+                "to three (3)."
+            Exit Function
+         End If
+         If mafParamValue(5) < 3 Then
+            sErrorDescription = "SMA 2 must be greater than or equal " + _
+                "to three (3)."
+            Exit Function
+         End If
+         ValidParameters = True
+      Catch exception As System.Exception When modOTError.FilterNativeException _
+                (System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorString)
+         LogError(exception, Err.Number, Err.Description, _
+            exception.StackTrace & vbNewLine & vbNewLine & _
+            "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrorString, False)
+      End Try
+   End Function
+   Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, _
+         ByVal oPlot As ZenveLor.CSystemPlotExBase, _
+         ByVal oSignals As ZenveLor.CVoteLineBase)
+      Dim sErrorString As String = String.Empty
+      Dim afInd() As Single   ' Dummy variable
+      Try
+         ' A False result from PlotIndicator draws nothing and is not reported to the caller.
+         PlotIndicator(oDP, afInd, oIndicators, oPlot, True)
+      Catch exception As System.Exception When modOTError.FilterNativeException _
+                (System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorString)
+         LogError(exception, Err.Number, Err.Description, _
+            exception.StackTrace & vbNewLine & vbNewLine & _
+            "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrorString, False)
+      End Try
+   End Sub
+   Public Overrides Function GetEntryFilterData(ByVal oDP As ZenveLor.CNSDPBase, _
+            ByVal oIndicators As ZenveLor.CIndicatorLibBase, _
+            ByRef afLongIndicator() As Single, _
+            ByRef afShortIndicator() As Single, _
+            ByRef bSeperateArrays As Boolean) As Boolean
+      '--- purpose: calculate indicator for entry filter
+      '    parameters: oDP - reference to data Object
+      '                afLongIndicator - array to put long indicator data
+      '                                  (set to nothing if same indicator
+      '                                  used for both)
+      '                afShortIndicator - array to put short indicator data
+      '                bSeperateArrays - return true if indicator value in
+      '                                  afIndicator and afShortIndicator different,
+      '                                  for same, return false
+      '    returns: true= successful, false = error caculating indicator
+      Dim sErrorString As String = String.Empty
+      Try
+         Dim bRetVal As Boolean
+         ' No plot object is given and bShouldPlot is False, so PlotIndicator only computes.
+         bRetVal = PlotIndicator(oDP, afLongIndicator, oIndicators, Nothing, False)
+         If bRetVal Then
+            ' Clone gives the short side its own copy of the values, so changing one array leaves
+            ' the other as it was.
+            afShortIndicator = CType(afLongIndicator.Clone(), Single())
+         End If
+         ' Both sides carry the same values.
+         bSeperateArrays = False
+         ' On False, afShortIndicator is left as it was passed in.
+         GetEntryFilterData = bRetVal
+      Catch exception As System.Exception When modOTError.FilterNativeException _
+                (System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorString)
+         LogError(exception, Err.Number, Err.Description, _
+            exception.StackTrace & vbNewLine & vbNewLine & _
+            "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrorString, False)
+      End Try
+   End Function
+   ''' <summary>
+   ''' Returns False without computing when any parameter is below 3 or there are too few records.
+   ''' In that case afIndicator is left as it came in.
+   ''' </summary>
+   Private Function PlotIndicator(ByVal oDP As ZenveLor.CNSDPBase, _
+            ByRef afIndicator() As Single, _
+            ByVal oIndicators As ZenveLor.CIndicatorLibBase, _
+            ByVal oPlot As ZenveLor.IOTSystemPlot, _
+            ByVal bShouldPlot As Boolean) As Boolean
+      '--- purpose: Calculate and/or plot indicator
+      '    parameters: oDP - DP object
+      '                afIndicator - indicator data array
+      '                oIndicators - indicator library object
+      '                oPlot - plot object
+      '                bShouldPlot - True to plot
+      '    returns: true= successful, false = error calculating indicator
+      Dim bRetVal As Boolean, afDummy() As Single, nRoc1 As Integer
+      Dim nRoc2 As Integer, nRoc3 As Integer, nRoc4 As Integer
+      Dim sma1 As Integer, sma2 As Integer, nMinRecReq As Integer
+      ' CInt rounds to the nearest integer with halves going to even, so 2.5 becomes 2 and then
+      ' fails the check below.
+      nRoc1 = CInt(mafParamValue(0))
+      nRoc2 = CInt(mafParamValue(1))
+      nRoc3 = CInt(mafParamValue(2))
+      nRoc4 = CInt(mafParamValue(3))
+      sma1 = CInt(mafParamValue(4))
+      sma2 = CInt(mafParamValue(5))
+      ' This uses the same record requirement as indKnowSureThing, which is 36 with the defaults.
+      nMinRecReq = Math.Max(Math.Max(nRoc1 + sma1, nRoc2 + sma1), _
+               Math.Max(nRoc3 + sma1, nRoc4 + sma2))
+      If nRoc1 >= 3 AndAlso nRoc2 >= 3 AndAlso nRoc3 >= 3 AndAlso _
+            nRoc4 >= 3 AndAlso sma1 >= 3 AndAlso sma2 >= 3 AndAlso _
+            oDP.NumRec >= nMinRecReq Then
+         bRetVal = oIndicators2.indKnowSureThing(0, oDP.NumRec, _
+               oDP.ArrClose(), nRoc1, nRoc2, nRoc3, nRoc4, _
+               sma1, sma2, afIndicator, oIndicators)
+         If Not bRetVal Then
+            Exit Function
+         ElseIf bShouldPlot Then
+            ReDim afDummy(oDP.NumRec - 1)
+            ' Drawing starts at nMinRecReq, the first index holding a value rather than
+            ' Single.MinValue.
+            oPlot.PlotFullIndicator(nMinRecReq, oDP.NumRec - 1, afIndicator, _
+               manLineColor(0), manLineStyle(0), manLineWidth(0), afDummy, _
+               afIndicator)
+            oPlot.PlotFullScaleAuto(afDummy, afIndicator)
+         End If
+         PlotIndicator = True
+      End If
+   End Function
+' ------------------------------------------------------------
+' INDICATOR TEMPLATE PARAMETERS
+'
+' ParamName0=ROC 1
+' ParamDefault0=10
+' ParamMin0=1
+' ParamMax0=50
+' ParamStep0=1
+'
+' ParamName1=ROC 2
+' ParamDefault1=15
+' ParamMin1=1
+' ParamMax1=50
+' ParamStep1=1
+'
+' ParamName2=ROC 3
+' ParamDefault2=20
+' ParamMin2=1
+' ParamMax2=50
+' ParamStep2=1
+'
+' ParamName3=ROC 4
+' ParamDefault3=30
+' ParamMin3=1
+' ParamMax3=50
+' ParamStep3=1
+'
+' ParamName4=SMA 1
+' ParamDefault4=9
+' ParamMin4=1
+' ParamMax4=50
+' ParamStep4=1
+'
+' ParamName5=SMA 2
+' ParamDefault5=6
+' ParamMin5=1
+' ParamMax5=50
+' ParamStep5=1
+'
+' LineName0=Know Sure Thing
+' LineName1=NONE
+' LineName2=NONE
+' LineName3=NONE
+' LineName4=NONE
+' LineName5=NONE
+' LineName6=NONE
+' LineName7=NONE
+' LineName8=NONE
+' LineName9=NONE
+'
+End Class

@@ -1,0 +1,179 @@
+Imports ZenveLor
+Imports VTIndi110
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' MACD histogram trendline-break system. It plots a histogram and a line from a second indicator
+''' pass.
+''' </summary>
+Public Class CSystemMACDHTLB
+    Inherits CSystemBase
+
+    'system variables
+    Private mnSystemParms As Integer
+    Private mnSystemLines As Integer
+    Private mnNumSystemParms As Integer
+    Private mnNumSystemLines As Integer
+
+    Private Const mfLOWEST_VALUE As Single = -2
+    ''' <summary>
+    ''' Passed to FilterSignals as the centre value for the threshold test.
+    ''' </summary>
+    Private Const mfCENTER_VALUE As Single = 0
+    Private Const mfHIGHEST_VALUE As Single = 2
+    Private Const mfINCREMENT_VALUE As Single = 1
+    Private Const mfSHORT_ABOVE As Single = 0
+    Private Const mfLONG_BELOW As Single = 0
+
+    Private moInd As CMACDHistogram
+
+    Private moTrendlines As CPatternTrendlines
+
+    ''' <summary>
+    ''' Signals are made for nStartRec..nEndRec only, with no plot. The histogram is computed over
+    ''' every record so its indices match oDP's.
+    ''' </summary>
+    Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
+        Dim strMessage As String = String.Empty
+
+        Try
+            Dim bFirstWin As Boolean
+            bFirstWin = False
+            Dim bSimulated As Boolean
+            bSimulated = True
+            Dim nParam1 As Integer
+            Dim nParam2 As Integer
+            Dim nParam3 As Integer
+            Dim fFirstThreshold As Single
+            Dim fSecondThreshold As Single
+
+            Dim afIndicatorData() As Single
+            Dim anSignalHist() As CPatternBase.TypePatternResult
+
+            ' Stays ahead of the three parameter reads below.
+            Call WriteParametersBack(Me, moInd, moTrendlines)
+
+            ' Each CInt rounds half to even: 12.5 gives 12 and 13.5 gives 14.
+            nParam1 = CInt(moInd.ParameterValue(0))
+            nParam2 = CInt(moInd.ParameterValue(1))
+            nParam3 = CInt(moInd.ParameterValue(2))
+
+            ' The first system slot feeds the second threshold. FilterSignals takes them in that
+            ' order.
+            fSecondThreshold = Me.ParameterValue(mnSystemParms + 0)
+            fFirstThreshold = Me.ParameterValue(mnSystemParms + 1)
+
+            ' On failure nothing is recorded for this range.
+            If oIndicators.indMACDHistogram(0, oDP.NumRec, oDP.ArrClose, nParam1, nParam2, nParam3, afIndicatorData) = False Then
+                Exit Sub
+            End If
+
+            anSignalHist = RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing,
+                                      False, moTrendlines, moInd, afIndicatorData)
+
+            ' Only filtered signals reach RecordSignals.
+            anSignalHist = FilterSignals(nStartRec, nEndRec, fSecondThreshold, fFirstThreshold, mfCENTER_VALUE,
+                                         bSimulated, oDP, afIndicatorData, anSignalHist)
+
+            Call RecordSignals(anSignalHist, oDP, oSignals, afIndicatorData)
+
+        Catch oErr As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strMessage)
+            Call LogError(oErr, Err.Number, Err.Description, oErr.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strMessage, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Recomputes signals across the full series, records them, then draws histogram, line and
+    ''' signals.
+    ''' </summary>
+    Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
+        Dim strMessage As String = String.Empty
+
+        Try
+            Dim afIndicatorData() As Single
+            Dim afTriggerData() As Single
+            Dim afTempData() As Single
+            Dim anSignalHist() As CPatternBase.TypePatternResult
+            Dim bPlotPivots As Boolean = False
+
+            Dim bSimulated As Boolean
+            bSimulated = True
+            Dim nParam1 As Integer
+            Dim nParam2 As Integer
+            Dim nParam3 As Integer
+            Dim fFirstThreshold As Single
+            Dim fSecondThreshold As Single
+
+            Dim bUseCurr As Boolean
+            Dim nCurrStart As Integer
+            Dim nCurrEnd As Integer
+
+            nCurrStart = 0
+            ' With no records this is -1, but the guards below exit first.
+            nCurrEnd = oDP.NumRec - 1
+
+
+            bUseCurr = True
+
+            Call WriteParametersBack(Me, moInd, moTrendlines)
+            Call WriteLinesBack(Me, moInd, moTrendlines)
+
+            nParam1 = CInt(moInd.ParameterValue(0))
+            nParam2 = CInt(moInd.ParameterValue(1))
+            nParam3 = CInt(moInd.ParameterValue(2))
+
+            fSecondThreshold = Me.ParameterValue(mnSystemParms + 0)
+            fFirstThreshold = Me.ParameterValue(mnSystemParms + 1)
+
+            ' Parameter 0 must be above zero and no larger than NumRec.
+            If moInd.ParameterValue(0) <= 0 Or _
+                moInd.ParameterValue(0) > oDP.NumRec Then
+                Exit Sub
+            End If
+
+            If oDP.NumRec <= 0 Then
+                Exit Sub
+            End If
+
+            If oIndicators.indMACDHistogram(0, oDP.NumRec, oDP.ArrClose, nParam1, nParam2, nParam3, afIndicatorData) = False Then
+                Exit Sub
+            End If
+
+            ' One array under three names, since assignment copies only the reference.
+            afTriggerData = afIndicatorData
+            afTempData = afIndicatorData
+            anSignalHist = RunSignals(nCurrStart, nCurrEnd, oDP, oSignals, oIndicators, oPlot,
+                                      bUseCurr, moTrendlines, moInd, afIndicatorData)
+            anSignalHist = FilterSignals(nCurrStart, nCurrEnd, fSecondThreshold, fFirstThreshold,
+                                         mfCENTER_VALUE, bSimulated, oDP, afIndicatorData, anSignalHist)
+            Call RecordSignals(anSignalHist, oDP, oSignals, afIndicatorData)
+
+            Dim afValues() As Single
+            With oDP
+                ' Second pass from mafParamValue, for display only. The signals used the values
+                ' read from moInd.
+                If oIndicators.indMACDHistogram(0, oDP.NumRec, oDP.ArrClose, mafParamValue(0), mafParamValue(1), mafParamValue(2), afValues) = True Then
+                    ' Holds NumRec zeros. For example, 100 records give indices 0..99.
+                    Dim afTempData2(oDP.NumRec - 1) As Single
+                    ' Histogram and line share colour, style and width slot 0.
+                    oPlot.PlotFullHistogram(0, oDP.NumRec - 1, 0, afValues, manLineColor(0), manLineStyle(0), manLineWidth(0), afTempData2, afValues)
+                    oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afValues, manLineColor(0), manLineStyle(0), manLineWidth(0), afTempData2, afValues)
+                    oPlot.PlotFullScaleAuto(afTempData2, afValues)
+
+                End If
+
+            End With
+
+            Call PlotSignals(anSignalHist, oDP, oSignals, oIndicators, oPlot, True, moTrendlines, moInd, afIndicatorData, afTempData, afTriggerData, False)
+
+            If bPlotPivots = True Then
+                Call PlotPivots(afIndicatorData, moTrendlines.ParameterValue(0), mnSystemLines, mnSystemLines, oPlot,
+                                oDP, manLineColor, manLineStyle, manLineWidth, afTempData, afTriggerData, oIndicators)
+            End If
+
+
+        Catch oErr As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strMessage)
+            Call LogError(oErr, Err.Number, Err.Description, oErr.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strMessage, False)
+        End Try
+    End Sub
+End Class

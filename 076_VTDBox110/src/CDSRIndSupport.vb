@@ -1,0 +1,90 @@
+Imports ZenveLor
+Imports System.Drawing
+
+''' <summary>
+''' Draws only Darvas box bottoms, plus an optional warning line above each bottom set by parameter
+''' 0.
+''' </summary>
+Public Class CDSRIndSupport
+    Inherits ZenveLor.CIndicatorBase
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Dim sDescription As String = String.Empty
+
+        Try
+            ' Both 0 and 100 are accepted. Plot skips the warning line at those values because it
+            ' would sit on the bottom or top.
+            If mafParamValue(0) < 0 Or mafParamValue(0) > 100 Then
+                sErrorDescription = "The warning line percentage must be a value from 0 to 100"
+                ValidParameters = False
+                Exit Function
+            End If
+            ValidParameters = True
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sDescription)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDescription, False)
+        End Try
+    End Function
+
+    Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, _
+            ByVal oSignals As CVoteLineBase)
+        Dim abCompleteBox() As Boolean
+        Dim afBottoms() As Single
+        Dim afTops() As Single
+        Dim alOldBarArray() As Integer
+        Dim sDescription As String = String.Empty
+
+        Try
+            Dim afUnuasalLow() As Single
+            Dim lIdx As Integer
+
+            If indDarvas(oDP, 0, oDP.NumRec, True, True, 3, afTops, afBottoms, alOldBarArray, abCompleteBox) Then
+
+                oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afBottoms, Me.manLineColor(0), _
+                                        Me.manLineStyle(0), Me.manLineWidth(0))
+
+                ' Example: top 110, bottom 100, parameter 25 puts the warning line at 102.5.
+                If mafParamValue(0) > 0 And mafParamValue(0) < 100 Then
+                    'support
+
+                    ReDim afUnuasalLow(oDP.NumRec - 1)
+
+                    For lIdx = 0 To oDP.NumRec - 1
+                        afUnuasalLow(lIdx) = afBottoms(lIdx) _
+                           + (afTops(lIdx) - afBottoms(lIdx)) _
+                           * (mafParamValue(0) / 100)
+                    Next
+
+                    oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afUnuasalLow, ColorTranslator.ToOle(Color.Red), _
+                                             enuLineStyle.SOLID, 1S)
+                End If
+
+            End If
+
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sDescription)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDescription, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Supplies box levels as separate long and short filter arrays.
+    ''' </summary>
+    Public Overrides Function GetEntryFilterData(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, _
+                                            ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, _
+                                            ByRef bSeperateArrays As Boolean) As Boolean
+        Dim abCompleteBox() As Boolean
+        Dim alOldBarArray() As Integer
+        Dim sDescription As String = String.Empty
+
+        Try
+            bSeperateArrays = True
+
+            ' Tops go to the long array and bottoms to the short array, the reverse of
+            ' CDSRIndResistance.
+            GetEntryFilterData = indDarvas(oDP, 0, oDP.NumRec, True, True, 3, afLongIndicator, afShortIndicator, _
+                                            alOldBarArray, abCompleteBox)
+
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sDescription)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDescription, False)
+        End Try
+    End Function
+End Class

@@ -1,0 +1,66 @@
+Imports ZenveLor
+Imports VelnoMex
+Imports VTVotingEngineResource110
+Imports ZenveLor.modLocalize
+Imports ZenveLor.modINIFile
+Imports VelnoMex.modUtility
+Imports VelnoMex.modSignals
+
+Friend Class ctlBlockARM2R3Probe
+    Inherits ZenveLor.ctlBase
+
+    Protected Overrides Sub TranslateForm()
+
+        fraArm2R3.Text = TL("Arm2 R3")
+
+    End Sub
+
+    Friend Sub SetupVoteProbe(ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, ByVal nRec As Integer, ByVal tARM2Output As CARM2KB.ARM2_KBOutput, ByVal nVotedSignal As modSignals.enuSigSign)
+
+        Dim oPeriod As New VelnoMex.CPeriod(oDP.Periodicity, oDP.Compression)
+        Dim nSignal As modSignals.enuSigSign = 0
+        Dim oRM As New VotingEngineResource
+        Dim oStream As IO.Stream
+        Dim oTT As New CVotingSignals.TypeTrack(oSignals, oPeriod, Nothing, Nothing)
+
+        Dim i As Integer
+
+        ' Records are taken as ascending, so the loop stops at the first record past nRec. If nRec
+        ' has several nonzero signals, the last one wins.
+        For i = 0 To oTT.nNumSignals - 1
+            If oTT.anRec(i) = nRec And SigSign(oTT.anSig(i)) <> 0 Then
+                nSignal = SigSign(oTT.anSig(i))
+            ElseIf oTT.anRec(i) > nRec Then
+                Exit For
+            End If
+        Next
+
+
+        ' The rule's output text takes precedence. When it is Nothing and this bar has a sign, the
+        ' label keeps its previous text.
+        If Not tARM2Output Is Nothing Then
+            lblArm2R3.Text = tARM2Output.skbInfo
+        ElseIf nVotedSignal = 0 And nSignal = 0 Then
+            lblArm2R3.Text = "No signal."
+        ElseIf Not (nVotedSignal = 0) And nSignal = 0 Then
+            lblArm2R3.Text = "Unable to find a knowledgebase match."
+        End If
+
+
+        ' X marks a vote with no sign on this bar. With neither a sign nor a vote, the previous
+        ' icon stays.
+        If nSignal = 1 Then
+            oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
+            picARM2R3.Image = Image.FromStream(oStream)
+        ElseIf nSignal = -1 Then
+            oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
+            picARM2R3.Image = Image.FromStream(oStream)
+        ElseIf Not (nVotedSignal = 0) Then
+            oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
+            picARM2R3.Image = Image.FromStream(oStream)
+        End If
+
+    End Sub
+
+
+End Class

@@ -1,0 +1,84 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmBlockAdvisorFiltering
+    Inherits ZenveLor.frmBase
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+    Friend WithEvents cmdCancel As System.Windows.Forms.Button
+    Friend WithEvents cmdOK As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents lblctlAdvisorFiltering1 As System.Windows.Forms.Label
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+		Me.components = New System.ComponentModel.Container
+		Me.cmdCancel = New System.Windows.Forms.Button
+		Me.cmdOK = New System.Windows.Forms.Button
+		Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+		Me.lblctlAdvisorFiltering1 = New System.Windows.Forms.Label
+		Me.SuspendLayout()
+		'
+		'cmdCancel
+		'
+		Me.cmdCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+		Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+		Me.cmdCancel.Location = New System.Drawing.Point(244, 152)
+		Me.cmdCancel.Name = "cmdCancel"
+		Me.cmdCancel.Size = New System.Drawing.Size(64, 24)
+		Me.cmdCancel.TabIndex = 1
+		Me.cmdCancel.Text = "&Cancel"
+		'
+		'cmdOK
+		'
+		Me.cmdOK.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+		Me.cmdOK.Location = New System.Drawing.Point(316, 152)
+		Me.cmdOK.Name = "cmdOK"
+		Me.cmdOK.Size = New System.Drawing.Size(64, 24)
+		Me.cmdOK.TabIndex = 2
+		Me.cmdOK.Text = "&OK"
+		'
+		'lblctlAdvisorFiltering1
+		'
+		Me.lblctlAdvisorFiltering1.Location = New System.Drawing.Point(0, 4)
+		Me.lblctlAdvisorFiltering1.Name = "lblctlAdvisorFiltering1"
+		Me.lblctlAdvisorFiltering1.Size = New System.Drawing.Size(388, 144)
+		Me.lblctlAdvisorFiltering1.TabIndex = 4
+		Me.lblctlAdvisorFiltering1.Text = "ctlAdvisorFiltering1"
+		Me.lblctlAdvisorFiltering1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+		Me.lblctlAdvisorFiltering1.Visible = False
+		'
+		'frmBlockAdvisorFiltering
+		'
+		Me.AcceptButton = Me.cmdOK
+		Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
+		Me.ClientSize = New System.Drawing.Size(382, 183)
+		Me.Controls.Add(Me.lblctlAdvisorFiltering1)
+		Me.Controls.Add(Me.cmdCancel)
+		Me.Controls.Add(Me.cmdOK)
+		Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+		Me.MaximizeBox = False
+		Me.MinimizeBox = False
+		Me.MinimumSize = New System.Drawing.Size(315, 155)
+		Me.Name = "frmBlockAdvisorFiltering"
+		Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Hide
+		Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+		Me.Text = "Advisor Filter Settings"
+		Me.ResumeLayout(False)
+
+	End Sub
+
+    Friend WithEvents ctlAdvisorFiltering1 As ctlAdvisorFiltering = New ctlAdvisorFiltering
+
+End Class

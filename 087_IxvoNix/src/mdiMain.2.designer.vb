@@ -1,0 +1,54 @@
+Partial Class mdiMain
+    Inherits IxvoNix.frmDirectX
+
+    Friend WithEvents IndicatorsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IndicatorToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IndicatorToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IndicatorToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IndicatorToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents MainMenu1 As System.Windows.Forms.MenuStrip
+    Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNew As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileOpen As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSeparator0 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileMainImport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileImportSeparator As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileImportBrowse As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileImportData As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileSaveAs As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileDelete As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPrintReports As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileOpenSeparatorPre As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileOpenProfile0 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileOpenSeparatorPost As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileExit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEdit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditDataSettings As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditServerSettings As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditSymbolList As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditChartOptions As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditSeparator As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuEditToDoList As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditPatterns As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditVotePCs As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuEditSetups As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditVBA As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuEditMapOptions As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditNewLeadingIndicator As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditLeadingIndicator As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditTransform As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuExchangeEdit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHolidayEdit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditBrokerSettings As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEditTradePlans As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEliteTraderSeparator As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuEditEliteTrader As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuView As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuViewCharts As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuViewList As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuViewList2 As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuViewBrokerage As System.Windows.Forms.ToolStripMenuItem
+End Class

@@ -1,0 +1,9 @@
+Partial Class ComboBoxTree_TreeView
+    Inherits System.Windows.Forms.TreeView
+
+    Private Sub InitializeComponent()
+        Me.Indent = 19
+
+    End Sub
+
+End Class

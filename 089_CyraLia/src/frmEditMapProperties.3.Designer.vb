@@ -1,0 +1,60 @@
+Partial Class frmEditMapProperties
+    Inherits ZenveLor.frmBase
+
+    Friend WithEvents lblControlColor As System.Windows.Forms.Label
+    Friend WithEvents hscChartOpaqueness As System.Windows.Forms.HScrollBar
+    Friend WithEvents lblChartOpaqueness As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cmdControlTextColor As System.Windows.Forms.Button
+    Friend WithEvents lblControlTextColor As System.Windows.Forms.Label
+    Friend WithEvents cmdBackgroundColor As System.Windows.Forms.Button
+    Friend WithEvents lblBackgroundColor As System.Windows.Forms.Label
+    Friend WithEvents lblSky As System.Windows.Forms.Label
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmdBackgroundImage As System.Windows.Forms.Button
+    Friend WithEvents optBackgroundImageFixed As System.Windows.Forms.RadioButton
+    Friend WithEvents optBackgroundImageNone As System.Windows.Forms.RadioButton
+    Friend WithEvents lblBackgroundImage As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbGroupShape As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbCylinderShape As System.Windows.Forms.ComboBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents cmbControlLook As System.Windows.Forms.ComboBox
+    Friend WithEvents mnuSkins As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuSkinClassic As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSkinStealth As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSkinLight As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmdGridColor As System.Windows.Forms.Button
+    Friend WithEvents lblGridColor As System.Windows.Forms.Label
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents cmdSectorColor As System.Windows.Forms.Button
+    Friend WithEvents lblSectorColor As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents cmdSectorTextColor As System.Windows.Forms.Button
+    Friend WithEvents lblSectorTextColor As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents cmdSectorBodyColor As System.Windows.Forms.Button
+    Friend WithEvents lblSectorBodyColor As System.Windows.Forms.Label
+    Friend WithEvents fraSectorPlacement As System.Windows.Forms.GroupBox
+    Friend WithEvents txtMaxColumns As System.Windows.Forms.TextBox
+    Friend WithEvents txtMaxRows As System.Windows.Forms.TextBox
+    Friend WithEvents optSectorPlacementMaxColumns As System.Windows.Forms.RadioButton
+    Friend WithEvents optSectorPlacementMaxRows As System.Windows.Forms.RadioButton
+    Friend WithEvents optSectorPlacementAuto As System.Windows.Forms.RadioButton
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents hscMaxRadius As System.Windows.Forms.HScrollBar
+    Friend WithEvents hscGroupSpacingX As System.Windows.Forms.HScrollBar
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents hscGroupSpacingY As System.Windows.Forms.HScrollBar
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents mnuSkinDefault As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmdShortSignalColor As System.Windows.Forms.Button
+    Friend WithEvents lblShortSignalColor As System.Windows.Forms.Label
+    Friend WithEvents lblShortSignal As System.Windows.Forms.Label
+
+End Class

@@ -1,0 +1,100 @@
+Imports System.Runtime.InteropServices
+Imports ZenveLor, VelnoMex
+
+''' <summary>
+''' Plus directional index computed from high, low and close. Parameter 0 is the period count, at
+''' least 2.
+''' </summary>
+Public Class CDirectionalIndexPlus
+    Inherits CIndicatorBase
+
+    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Const sPROCEDURE As String = "CDirectionalIndexPlus.ValidParameters"
+        Dim sNativeStackInfo As String = [String].Empty
+
+        Try
+            ' Plot and GetEntryFilterData use this value without checking it again.
+            If ParameterValue(0) < 2 Then
+                sErrorDescription = "Periods cannot be less than two."
+                Return False
+            End If
+
+            Return True
+
+        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
+            modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)
+        End Try
+
+    End Function
+
+    Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
+        Const sPROCEDURE As String = "CDirectionalIndexPlus.Plot"
+        Dim sNativeStackInfo As String = [String].Empty
+
+        Try
+            Dim nPeriods As Integer
+            Dim afHigh() As Single, afLow() As Single, afClose() As Single, afInd() As Single
+
+            nPeriods = ParameterValue(0)
+
+            afHigh = oDP.ArrHigh
+            afLow = oDP.ArrLow
+            afClose = oDP.ArrClose()
+
+            With oDP
+                ' The second argument is the end index NumRec - 1, not the record count. Drawing
+                ' starts at bar nPeriods, so with 14 periods bars 0 to 13 stay blank.
+                If oIndicators.indDirectionalIndexPlus(0, .NumRec - 1, nPeriods, afHigh, afLow, afClose, afInd) Then
+                    'Plot results in passed chart
+                    oPlot.PlotFullIndicator(nPeriods, .NumRec - 1, afInd, manLineColor(0), LineStyle(0), LineWidth(0), afInd, afInd)
+                    ' The indicator array serves as both min and max, so the scale fits its own
+                    ' values.
+                    oPlot.PlotFullScaleAuto(afInd, afInd)
+                End If
+            End With
+
+        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
+            modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)
+        End Try
+
+    End Sub
+
+    Public Overrides Function GetEntryFilterData(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean) As Boolean
+        Const sPROCEDURE As String = "CDirectionalIndexPlus.GetEntryFilterData"
+        Dim sNativeStackInfo As String = [String].Empty
+
+        Try
+            Dim bRetVal As Boolean
+            Dim nPeriods As Integer
+            Dim afHigh() As Single, afLow() As Single, afClose() As Single, afInd() As Single
+
+            nPeriods = ParameterValue(0)
+
+            afHigh = oDP.ArrHigh
+            afLow = oDP.ArrLow
+            afClose = oDP.ArrClose()
+
+            With oDP
+                bRetVal = oIndicators.indDirectionalIndexPlus(0, .NumRec - 1, nPeriods, afHigh, afLow, afClose, afInd)
+
+                'Results are only calculated once, so give the afLongIndicator and
+                'afShortIndicator arrays their own copies of the same values...
+                afLongIndicator = CType(afInd.Clone(), Single())
+                ' Unlike the indicators that share one array reference, the two sides here are
+                ' independent.
+                afShortIndicator = CType(afInd.Clone(), Single())
+
+                'BCS does not support Seperate Arrays for Long and Short Side of Indicator
+                bSeperateArrays = False
+            End With
+
+            ' bRetVal comes from the calculation alone. The assignments above do not change it.
+            Return bRetVal
+
+        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
+            modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)
+        End Try
+
+    End Function
+
+End Class

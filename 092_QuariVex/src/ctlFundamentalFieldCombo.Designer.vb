@@ -1,0 +1,33 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ctlFundamentalFieldCombo
+    Inherits System.Windows.Forms.ComboBox
+
+    'Combo overrides dispose to clean up the component list.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.SuspendLayout()
+        '
+        'ctlFundamentalFieldCombo
+        '
+        Me.Name = "ctlFundamentalFieldCombo"
+        Me.Size = New System.Drawing.Size(156, 20)
+        Me.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.Sorted = True
+        Me.ResumeLayout(False)
+
+    End Sub
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class frmSectorSelector
+    Inherits VelnoMex.frmThrottleBase
+
+End Class
