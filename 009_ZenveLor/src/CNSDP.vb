@@ -110,6 +110,16 @@ Public MustInherit Class CNSDPBase
     ''' <remarks></remarks>
     Public MustOverride ReadOnly Property SupportsOptions() As Boolean Implements INSDP.SupportsOptions
 
+    Public MustOverride ReadOnly Property Symbol() As String
+    Public MustOverride ReadOnly Property Country() As String
+    Public MustOverride ReadOnly Property Exchange() As String
+    Public MustOverride ReadOnly Property SymbolType() As enuSymbolType
+    Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity
+    Public MustOverride ReadOnly Property Compression() As Short
+    Public MustOverride ReadOnly Property TickSize() As Double
+    Public MustOverride ReadOnly Property NumRec() As Integer
+    Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single
+
     ''' <summary>
     ''' Gets an array of closing prices (as single)
     ''' </summary>

@@ -37,7 +37,7 @@ Public MustInherit Class CSystemBase
     End Sub
 
     ' Overridable interface
-    Public Overridable ReadOnly Property AdvisorText() As String
+    Public Overridable ReadOnly Property AdvisorText() As String Implements IOTSystem.AdvisorText
         Get
             ' Catch any errors here to prevent killing the UI
             Dim sRet As String = String.Empty
@@ -60,7 +60,7 @@ Public MustInherit Class CSystemBase
     End Property
 
     ' Interface properties/methods
-    Public ReadOnly Property [Class]() As enuSystemClass
+    Public ReadOnly Property [Class]() As enuSystemClass Implements IOTSystem.Class
         Get
             ' Catch any errors here to prevent killing the UI
             Dim sRet As String = String.Empty

@@ -31,7 +31,7 @@ Public MustInherit Class CSystemPlotExBase
     ''' <summary>
     ''' Wraps the protected msProgID field; it stays Nothing until something assigns it.
     ''' </summary>
-    Public Property ProgID() As String
+    Public Property ProgID() As String Implements IOTSystemPlotEx.ProgID
         Get
             ' Catch any errors here to prevent killing the UI
             Dim sRet As String = String.Empty

@@ -292,4 +292,174 @@ Public Interface INSIndicatorLib
     Function indLog10(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByRef afData() As Single, ByRef afLogTen() As Single) As Boolean
     'indVolatilityBreakoutRange
     Function indVolatilityBreakoutRange(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByVal lPeriods As Integer, ByVal fRange As Single, ByRef afUpper() As Single, ByRef afLower() As Single, ByRef afRange() As Single) As Boolean
+    ReadOnly Property CustomerNumber() As Integer
+    Function indCAR(
+          ByVal lStartRec As Integer,
+          ByVal lNumRec As Integer,
+          ByRef afData() As Single,
+          ByRef afCAR() As Single
+          ) As Boolean
+    Function indR2VRatio(
+          ByVal oDP As CNSDPBase,
+          ByVal nPeriods As Integer,
+          ByRef afR2V() As Single
+          ) As Boolean
+    Function indStdDevSample(
+          ByVal lStartRec As Integer,
+          ByVal lNumRec As Integer,
+          ByRef afValues() As Single,
+          ByVal lPeriods As Integer,
+          ByRef afStdDev() As Single
+          ) As Boolean
+    Function indCoVariance(
+          ByVal nStartRec As Integer,
+          ByVal nNumRec As Integer,
+          ByVal afData1() As Single,
+          ByVal afData2() As Single,
+          ByVal nPeriods As Integer,
+          ByRef afCoVariance() As Single
+          ) As Boolean
+    Function indCorrelation(
+          ByVal nStartRec As Integer,
+          ByVal nNumRec As Integer,
+          ByVal afData1() As Single,
+          ByVal afData2() As Single,
+          ByVal nPeriods As Integer,
+          ByRef afCorrelation() As Single
+          ) As Boolean
+    Function indCorrelationNormalized(
+          ByVal nStartRec As Integer,
+          ByVal nNumRec As Integer,
+          ByVal afTargetClose() As Single,
+         ByVal afReferenceClose() As Single,
+         ByVal nPeriods As Integer,
+         ByRef afCorrelation() As Single
+         ) As Boolean
+    Function indZigZag(
+                            ByVal nStartRec As Integer,
+                            ByVal nNumRec As Integer,
+                            ByVal afHigh As Single(),
+                            ByVal afLow As Single(),
+                            ByVal nPeriods As Integer,
+                            ByRef anPeaks() As Integer,
+                            ByRef anValleys() As Integer
+                            ) As Boolean
+    Function indMarketBreadth(
+          ByVal nMarketBreadth As CIndicatorLibBase.enuMarketBreadthIndicator,
+          ByVal nExchange As CIndicatorLibBase.enuMarketBreadthExchange,
+          ByVal oDP As CNSDPBase,
+          ByRef afIndicator() As Single,
+          ByRef nOffSet As Integer,
+          ByRef nNumRec As Integer
+          ) As Boolean
+    Function indMoneyZoneData(
+          ByVal oDP As CNSDPBase,
+          ByVal nStartRec As Integer,
+          ByVal nEndRec As Integer,
+          ByVal afTPOPriceScale() As Single,
+          ByRef afTPOCount() As Single,
+          ByRef fValueAreaLow As Single,
+          ByRef fPointOfControl As Single,
+          ByRef fValueAreaHigh As Single,
+          ByRef nValueAreaLowIndex As Integer,
+          ByRef nPOCIndex As Integer,
+          ByRef nValueAreaHighIndex As Integer
+          ) As Boolean
+    Function indMoneyZoneVolumeData(
+         ByVal oDP As CNSDPBase,
+         ByVal nStartRec As Integer,
+         ByVal nEndRec As Integer,
+         ByVal afTPOPriceScale() As Single,
+         ByRef afTPOVolume() As Single,
+         ByRef fMaxVolumePrice As Single,
+         ByRef nMVIndex As Integer,
+         ByRef fMaxVolume As Single
+         ) As Boolean
+    Function indMoneyZoneScale(
+          ByVal oDP As CNSDPBase,
+          ByVal nStartRec As Integer,
+          ByVal nEndRec As Integer,
+          ByVal fTPOIncrement As Single,
+          ByVal nUnit As enuMoneyZoneUnit,
+          ByRef afTPOPriceScale() As Single
+          ) As Boolean
+    Sub indDetermineMoneyZoneRecordRange(ByVal oDP As COTDPBase,
+                                           ByVal nLookback As Integer,
+                                          ByVal nHistorical As enuMoneyZoneHistorical,
+                                           ByVal nNumRec As Integer,
+                                           ByRef nStartRec As Integer,
+                                           ByRef nEndRec As Integer
+                                           )
+    Sub indDetermineMoneyZoneRecordRange2(ByVal oDP As COTDPBase,
+                                           ByVal nLookback As Integer,
+                                          ByVal nHistorical As enuMoneyZoneHistorical,
+                                           ByVal nNumRec As Integer,
+                                           ByVal nBoundary As enuMoneyZoneBoundaries,
+                                           ByRef nStartRec As Integer,
+                                           ByRef nEndRec As Integer
+                            )
+    Function indInitializeWTPivots(
+    ByRef afHigh() As Single,
+    ByRef afLow() As Single,
+    ByRef afClose() As Single,
+    ByRef nPivotType As Integer,
+    ByRef fNewPivot As Single,
+    ByRef nNewPivotBar As Integer,
+    ByRef anLowBar() As Integer,
+    ByRef afLowPivot() As Single,
+    ByRef anHighBar() As Integer,
+    ByRef afHighPivot() As Single,
+    ByRef bSignalOK As Boolean,
+    ByVal PivotCount As Integer,
+    ByVal nStart As Integer
+    ) As Boolean
+    Function indWTPivots(
+   ByVal fHigh As Single,
+   ByVal fLow As Single,
+   ByVal fClose As Single,
+   ByRef afMeasure() As Single,
+   ByVal nRec As Integer,
+   ByRef nPivotType As Integer,
+   ByRef fNewPivot As Single,
+   ByRef nNewPivotBar As Integer,
+   ByRef anLowBar() As Integer,
+   ByRef afLowPivot() As Single,
+   ByRef anHighBar() As Integer,
+   ByRef afHighPivot() As Single,
+   ByVal fPivotSense As Single,
+   ByRef bSignalOK As Boolean,
+   ByRef afATR() As Single
+   ) As Boolean
+    Function indTSA(
+                   ByVal oDP As CNSDPBase,
+                   ByVal afData() As Single,
+                   ByVal nPeriodicity As Integer,
+                   ByVal nSegments As Integer,
+                   ByVal nMethod As Integer,
+                   ByVal bAutomaticScaling As Boolean,
+                   ByVal nAutomaticBars As Integer,
+                   ByVal fMinimumScale As Single,
+                   ByVal fMaximumScale As Single,
+                   ByVal nSegmentsBack As Integer,
+                   ByRef afTSI() As Single) As Boolean
+    Function indMaxDrawDown(
+          ByVal lStartRec As Integer,
+          ByVal lNumRec As Integer,
+          ByRef afData() As Single,
+          ByRef afMaxDrawDown() As Single
+          ) As Boolean
+    Function indCalmar(
+         ByVal lStartRec As Integer,
+         ByVal lNumRec As Integer,
+         ByRef afData() As Single,
+         ByRef afCalmar() As Single
+         ) As Boolean
+    Function indCalculateMoneyFlow(
+         ByVal lStartRec As Integer,
+         ByVal lNumRec As Integer,
+         ByRef afData() As Single,
+         ByRef afVolume() As Single,
+         ByVal nPeriods As Integer,
+         ByRef afValues() As Single
+         ) As Boolean
 End Interface

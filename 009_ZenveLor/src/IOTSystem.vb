@@ -12,6 +12,8 @@ Public Interface IOTSystem
     ReadOnly Property [Class]() As ZenveLor.enuSystemClass
     ReadOnly Property AdvisorText() As String
     ReadOnly Property NumMeasurements() As Integer
+    ReadOnly Property MeasurementName(ByVal nIndex As Integer) As String
+    Function GetMeasurementIndex(ByVal sMeasurementName As String) As Integer
     Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As INSDP, ByVal oSignals As ZenveLor.IOTSignals, ByVal oIndicators As INSIndicatorLib)
     Sub CreatePlot(ByVal oDP As INSDP, ByVal osignals As IOTSignals, ByVal oIndicators As INSIndicatorLib, ByVal oPlot As IOTSystemPlot)
     ''' <summary>

@@ -549,12 +549,13 @@ HandleGenericSystemError:
         sDescription = ""
         sCallStack = ""
 
-        ' The pointer is narrowed with ToInt32 to match the declared Int32 parameters.
-        If NSExceptionDescription(nExceptionPointers.ToInt32, sDescription) = False Then
+        ' The pointer is narrowed with ToInt32 to match the declared Int32 parameters. A runtime
+        ' without exception pointers (Mono) gives IntPtr.Zero, which leaves nothing to describe.
+        If nExceptionPointers = IntPtr.Zero OrElse NSExceptionDescription(nExceptionPointers.ToInt32, sDescription) = False Then
             sDescription = "Description N/A"
         End If
 
-        If NSCallStack(nExceptionPointers.ToInt32, sCallStack) = False Then
+        If nExceptionPointers = IntPtr.Zero OrElse NSCallStack(nExceptionPointers.ToInt32, sCallStack) = False Then
             sCallStack = "Call Stack N/A"
         End If
         sNativeExceptionInfo = sDescription & vbCrLf & sCallStack
@@ -628,6 +629,8 @@ HandleGenericSystemError:
             Exit Sub
         End If
 
+        ' Mono indents its stack lines by two spaces, where this parser expects three.
+        sFullStack = System.Text.RegularExpressions.Regex.Replace(sFullStack, "(?m)^  at ", "   at ")
         oSplit = sFullStack.Split(anNewLine)
         If oSplit.Length = 0 Then
             Exit Sub
@@ -722,7 +725,7 @@ HandleGenericSystemError:
     ''' Plugins or Dlls folder is stepped out of, case-insensitively, so the result is the
     ''' application root.
     ''' </summary>
-    Private Function AppPath() As String
+    Friend Function AppPath() As String
 
         If Not Assembly.GetEntryAssembly Is Nothing Then
             AppPath = Assembly.GetEntryAssembly.Location

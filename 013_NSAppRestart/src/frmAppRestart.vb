@@ -39,7 +39,7 @@ Public Class frmAppRestart
         Threading.Thread.Sleep(5000)
 
         'close app at sAppFullPath
-        procs = Process.GetProcessesByName(sAppFileName)
+        procs = ProcessesByName(sAppFileName)
         ' Matching is by file name only, so copies started from any path are closed too.
         For Each proc As System.Diagnostics.Process In procs
           ' A failed polite close is only logged, and the Finally still kills the process.
@@ -80,6 +80,29 @@ Public Class frmAppRestart
       LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErrContext, True)
     End Try
   End Sub
+
+  ''' <summary>
+  ''' The processes of the program named sAppFileName. Under Mono a managed program's process is
+  ''' named after the runtime, so those whose command line runs sAppFileName.exe are added.
+  ''' </summary>
+  Private Shared Function ProcessesByName(ByVal sAppFileName As String) As Diagnostics.Process()
+    Dim colProcs As New List(Of Diagnostics.Process)(Process.GetProcessesByName(sAppFileName))
+
+    For Each proc As Diagnostics.Process In Process.GetProcesses()
+      Try
+        For Each sArg As String In File.ReadAllText("/proc/" & proc.Id & "/cmdline").Split(ControlChars.NullChar)
+          If sArg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
+            If String.Compare(Path.GetFileNameWithoutExtension(sArg), sAppFileName, True) = 0 Then colProcs.Add(proc)
+            Exit For
+          End If
+        Next
+      Catch ex As IOException
+        ' No command line to read (not Linux, or the process has ended).
+      End Try
+    Next
+
+    Return colProcs.ToArray()
+  End Function
 
   Private Sub Log(ByVal sEntry As String)
     Using ioLog As New StreamWriter(Application.StartupPath & "\NSAppRestart.log", True)

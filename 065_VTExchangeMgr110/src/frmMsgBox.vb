@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports VelnoMex.modAppUtils
 Imports ZenveLor.modOTError
 
 Partial Friend Class frmMsgBox
@@ -17,6 +16,14 @@ Partial Friend Class frmMsgBox
 	''' </summary>
 	Dim mfTimer As Double
 	
+	''' <summary>
+	''' The error box of modOTError.Report. It has only its OK button, whichever button set is asked
+	''' for, and waits for the user.
+	''' </summary>
+	Public Overloads Sub Activate(ByVal sTitle As String, ByVal sCaption As String, ByVal nButton As MsgBoxButton)
+		Activate_Form(sTitle, sCaption, Short.MaxValue)
+	End Sub
+
 	Sub Activate_Form(ByVal sTitle As String, ByVal sCaption As String, ByVal nTimeout As Short)
 		
 		Dim oGr As System.Drawing.Graphics
@@ -180,3 +187,12 @@ Partial Friend Class frmMsgBox
 		End Try
 	End Sub
 End Class
+
+''' <summary>
+''' The button set modOTError.Report asks frmMsgBox for.
+''' </summary>
+Public Enum MsgBoxButton
+    [Default]
+    Ok
+End Enum
+

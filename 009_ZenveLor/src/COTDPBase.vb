@@ -1,0 +1,6 @@
+Option Strict Off
+Option Explicit On
+
+Partial Public MustInherit Class COTDPBase
+    Public MustOverride Property ProfitData() As IProfitData
+End Class
