@@ -94,7 +94,7 @@ Friend Class CBaronizer
 
             ' Helper code produced while converting has to run before the body reads it, so it
             ' goes in at position 0.
-            ConvertToBarExpression(oInfo, oVBA, oCode, True, True, True, True)
+            ConvertToBarExpression(oInfo, (oVBA), oCode, True, True, True, True)
             If oCode.Count > 0 Then oVBA.Insert(0, oCode)
 
             ' Target of the Goto emitted for each Return. It sits at the end of the body, so a
@@ -1089,7 +1089,7 @@ Friend Class CBaronizer
             End If
 
             oAssignToBarExpression = DetermineBarOffsetExpr(oInfo, oAssignment.RightExpression, True)
-            ConvertToBarExpression(oInfo, oAssignment, oInfo.oParsed, True, True, True, False)
+            ConvertToBarExpression(oInfo, (oAssignment), oInfo.oParsed, True, True, True, False)
             If oAssignToBarExpression IsNot Nothing Then
                 oPrependStatement = New CStatementIf( _
                         oAssignToBarExpression, _

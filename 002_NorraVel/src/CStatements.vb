@@ -207,6 +207,9 @@ Friend Class CStatementIf
         maoThenStatement = aoThenStatement
         moElseStatement = oElseStatement
     End Sub
+    Public Sub New(ByVal oIfExpr As CExprBase, ByVal oThenStatement As CStatementBase, ByVal oElseStatement As CStatementBase)
+        Me.New(New CExprBase() {oIfExpr}, New CStatementBase() {oThenStatement}, oElseStatement)
+    End Sub
 #End Region
 #Region "CStatementBase Overrides"
     Public Overrides Function GenerateCode(ByVal nIndent As Integer, ByRef anSourceLineNumbers() As Integer) As String

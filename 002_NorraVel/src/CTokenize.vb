@@ -364,8 +364,9 @@ Public Class CTokenize
 
         End Select 'Select Case sLine
 
-        'Take care of possible ":" separator in this line
-        ProcessLineSeparator(asWords, sComment, nIndex, nIndex, asLines, anLineNumbers, anStatements)
+        'Take care of possible ":" separator in this line. A single-line If keeps its separators:
+        'they belong to its Then or Else part, which GetIfExpressions tokenizes on its own.
+        If anStatements(nIndex) <> enuVBStatements.enuIfThenSingleLine Then ProcessLineSeparator(asWords, sComment, nIndex, anLineNumbers(nIndex), asLines, anLineNumbers, anStatements)
 
       ElseIf sComment.Length > 0 Then
         anStatements(nIndex) = enuVBStatements.enuComment

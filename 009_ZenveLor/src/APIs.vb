@@ -575,6 +575,7 @@ Public Interface INSDP
     ReadOnly Property ArrClose() As Single()
     ReadOnly Property ArrVolume() As Single()
     ReadOnly Property ArrDate() As Date()
+    ReadOnly Property NumRec() As Integer
 
     ReadOnly Property High(ByVal lRec As Integer) As Single
     ReadOnly Property Low(ByVal lRec As Integer) As Single

@@ -117,8 +117,9 @@ Public MustInherit Class CNSDPBase
     Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity
     Public MustOverride ReadOnly Property Compression() As Short
     Public MustOverride ReadOnly Property TickSize() As Double
-    Public MustOverride ReadOnly Property NumRec() As Integer
+    Public MustOverride ReadOnly Property NumRec() As Integer Implements INSDP.NumRec
     Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single
+    Public MustOverride Property ProfitData() As IProfitData
 
     ''' <summary>
     ''' Gets an array of closing prices (as single)

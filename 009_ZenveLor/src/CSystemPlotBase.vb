@@ -76,6 +76,7 @@ Public MustInherit Class CSystemPlotBase
     Public MustOverride Sub PlotVolumePolyLine(ByRef anRecords() As Integer, ByRef afValues() As Single, ByVal nNumValues As Integer, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlot.PlotVolumePolyLine
     Public MustOverride Sub PlotVolumeIndicator(ByVal lStartRecord As Integer, ByVal lEndRecord As Integer, ByRef afValues() As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlot.PlotVolumeIndicator
     Public MustOverride Sub PlotVolumeSignals(ByVal oSignals As CSignalsExBase)
+    Public MustOverride ReadOnly Property Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer
 
     ''' <summary>
     ''' The WithColors variants take most arrays ByVal: an implementation can still change the

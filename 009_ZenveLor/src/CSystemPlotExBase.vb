@@ -48,9 +48,9 @@ Public MustInherit Class CSystemPlotExBase
         End Set
     End Property
 
-    Private ReadOnly Property Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer Implements IOTSystemPlotEx.Palette
+    Private ReadOnly Property IOTSystemPlotEx_Palette(ByVal nPaletteIndex As enuPCDPalette) As Integer Implements IOTSystemPlotEx.Palette
         Get
-            Palette = Me.Palette(nPaletteIndex)
+            IOTSystemPlotEx_Palette = Me.Palette(nPaletteIndex)
         End Get
     End Property
 

@@ -9,6 +9,7 @@ Public Interface INSMouse
     Property Pointer() As enuMousePointers
     Property Dragging() As Boolean
     Property DropSupported() As Boolean
+    Property MouseForm() As INSMouseForm
     ''' <summary>
     ''' The callback is stored under sKey, and RemoveNotify takes only that key, so the caller must
     ''' keep the key to unregister.

@@ -11,6 +11,7 @@ Public Interface IOTProcessStatus
     ''' </summary>
     Property ProcessPercent() As Single
     Property ProcessMinorPercent() As Single
+    Property ProcessMajorPercent() As Single
     Property ProcessIsDone() As Boolean
     Property ProcessIsCanceled() As Boolean
     Property ProcessIsCancelable() As Boolean

@@ -8,6 +8,8 @@ Imports System.Runtime.InteropServices
 Public Interface IWorld
 
     Property Name() As String
+    ReadOnly Property BTLength() As Integer
+    ReadOnly Property FTLength() As Integer
     ReadOnly Property MinPeriodicity() As enuPeriodicity
     ReadOnly Property MinCompression() As Short
     ''' <summary>

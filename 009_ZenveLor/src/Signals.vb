@@ -15,6 +15,13 @@ Public MustInherit Class CSignalsBase
         enuBoth = 2
     End Enum
 
+    ''' <summary>
+    ''' The form without positions that most stops call; by default it is GetNextTradeEx.
+    ''' </summary>
+    Overridable Function GetNextTrade(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
+        Return GetNextTradeEx(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong)
+    End Function
+
     ' OT developers may want to overload this method, which is the one you'll call if they don't decide to implement it.
     ' Call GetNextTradeEx instead (see body below).
 
@@ -109,11 +116,7 @@ Public MustInherit Class CSignalsExBase
         Return Me.GetNextTradeEx(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong)
     End Function
 
-    Private ReadOnly Property LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
-        Get
-            Return Me.LastSignal
-        End Get
-    End Property
+    MustOverride ReadOnly Property LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
 
     Private Sub IOTSignalsEx_Reset() Implements IOTSignalsEx.Reset
         Call Me.Reset()

@@ -1,6 +1,0 @@
-Option Strict Off
-Option Explicit On
-
-Partial Public MustInherit Class COTDPBase
-    Public MustOverride Property ProfitData() As IProfitData
-End Class
