@@ -10,6 +10,15 @@ Imports ZenveLor
 Public Class CRisingStop
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Rising Stop", "RisingStop", "Starts at the close less (long) or plus (short) a number of ATRs and moves each bar by a number of the previous bar's ATRs.")
+        InitializeParameters(0, "Initial ATRs", enuParamType.enuParamTypeFloat, 2)
+        InitializeParameters(1, "ATRs per Bar", enuParamType.enuParamTypeFloat, 0.5)
+        InitializeParameters(2, "ATR Periods", enuParamType.enuParamTypePeriod, 14)
+        InitializeDisplaySettings(1, New String() {"Rising Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, False, True, False, INSStops.enuEntryCalcOptions.enuClose, False)
+    End Sub
+
     Public Overrides ReadOnly Property Summary() As String
         Get
             Dim sCurFuncName As String = "Summary"
@@ -47,7 +56,7 @@ Public Class CRisingStop
             nRecEntry = tExitInfo.nExitBar  'used to pass in by ref and get out by ref (prevents trailing past new entry rec)
 
             ' Returning here leaves tExitInfo untouched, including bActive.
-            If mafParamValue(2) <= 0 And mnUnit = enuPriceUnit.Absolute Then Exit Sub
+            If mafParamValue(2) <= 0 And mnUnit = enuPriceUnit.enuPriceUnitPoints Then Exit Sub
             adClose = oDP.ArrClose()
             adHigh = oDP.ArrHigh()
             adLow = oDP.ArrLow()
@@ -76,11 +85,11 @@ Public Class CRisingStop
                 ' never exits. The > 0 check skips an unset level, and lEntryRec > 0 disables
                 ' exits for an entry at record 0.
                 If bLong And ((adLow(nRecCtr) < fPrice(nRecCtr - 1)) And fPrice(nRecCtr - 1) > 0) And lEntryRec > 0 Then
-                    tExitInfo.nExitBar = nRecCtr: tExitInfo.nSigExit = enuStops.RisingStop
+                    tExitInfo.nExitBar = nRecCtr: tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                     ' Only the first crossing counts.
                     Exit For
                 ElseIf Not bLong And ((adHigh(nRecCtr) > fPrice(nRecCtr - 1)) And fPrice(nRecCtr - 1) > 0) And lEntryRec > 0 Then
-                    tExitInfo.nExitBar = nRecCtr: tExitInfo.nSigExit = enuStops.RisingStop
+                    tExitInfo.nExitBar = nRecCtr: tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                     Exit For
                 End If
             Next
@@ -107,7 +116,7 @@ Public Class CRisingStop
 
             ' Nothing to draw without data records.
             If oDP.NumRec <= 0 Then Exit Sub
-            If mafParamValue(2) <= 0 And mnUnit = enuPriceUnit.Absolute Then Exit Sub
+            If mafParamValue(2) <= 0 And mnUnit = enuPriceUnit.enuPriceUnitPoints Then Exit Sub
 
             ' The first call starts at position 0. Later calls pass back the nPosition returned by
             ' the previous call, until GetNextTrade returns False.

@@ -163,7 +163,7 @@ Public MustInherit Class CPlottableBase
     Protected mnPlotType As enuPlotType
 
     'Security
-    Protected msSymbol As String
+    Protected msSymbol As String = String.Empty
     Protected msCountry As String
     Protected msExchange As String
     Protected mnSymbolType As enuSymbolType

@@ -379,6 +379,13 @@ Imports System.Collections.Generic
         LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, sStack, bTopRoutine, mbSilentReport)
     End Sub
 
+    ''' <summary>
+    ''' The stack as text and no bTopRoutine, as most handlers call it: logged as with False.
+    ''' </summary>
+    Public Sub LogError(ByVal oException As Exception, ByVal nError As Integer, ByVal sErrorDescription As String, ByVal sStack As String)
+        LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, sStack, False, mbSilentReport)
+    End Sub
+
     Public Sub LogError(ByVal oException As Exception, ByVal nError As Integer, ByVal sErrorDescription As String, ByVal sStack As String, _
                         ByVal bTopRoutine As Boolean, ByVal bSilent As Boolean)
         LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, sStack, bTopRoutine, bSilent)

@@ -6,6 +6,16 @@ Imports ZenveLor
 
 Public Class CindCamPivot
     Inherits ZenveLor.CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("CamPivot", "CamPivot", "Camarilla pivot levels of each session, from the session open and the previous session's high and low.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, "Level", enuParamType.enuParamTypeInteger, 0)
+        InitializeParameters(1, "Show Current", enuParamType.enuParamTypeBoolean, 0)
+        InitializeParameters(2, "Show First/Second", enuParamType.enuParamTypeBoolean, 0)
+        InitializeParameterDisplaySettings(0, -5, 5)
+        InitializeDisplaySettings(10, New String() {"R1", "R2", "R3", "R4", "Pivot", "S1", "S2", "S3", "S4", "Breakout"})
+    End Sub
 #Region "Overrides"
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 
@@ -423,6 +433,14 @@ End Class
 Public Class indTimeAxis
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Time Axis", "TimeAxis", "Vertical lines that divide each intraday session into equal parts.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, "Divisions", enuParamType.enuParamTypeInteger, 4)
+        InitializeParameters(1, "Current Session Only", enuParamType.enuParamTypeBoolean, 0)
+        InitializeDisplaySettings(1, New String() {"Time Axis"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Const sPROCEDURE As String = "ValidParameters"
@@ -462,7 +480,7 @@ Public Class indTimeAxis
             Dim nTickBar As Integer
 
 
-            If oDP.Periodicity <> enuPeriodicity.Intraday Then
+            If oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
                 Exit Sub
             End If
 
@@ -533,7 +551,7 @@ Public Class indTimeAxis
 
             ' This check comes before the ReDim, so non-intraday data returns False with the
             ' caller's arrays left unchanged.
-            If oDP.Periodicity <> enuPeriodicity.Intraday Then
+            If oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
                 GetEntryFilterData = False
                 Exit Function
             End If

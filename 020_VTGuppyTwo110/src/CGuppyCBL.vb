@@ -8,6 +8,14 @@ Imports ZenveLor
 Public Class CGuppyCBL
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Guppy CBL", "GuppyCBL", "Guppy countback line: the level a close must break to reverse the trend, found by counting back over the highs (falling) or lows (rising).")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, "Count", enuParamType.enuParamTypeInteger, 3)
+        InitializeParameterDisplaySettings(0, 0, 4)
+        InitializeDisplaySettings(2, New String() {"Rising CBL", "Falling CBL"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     ''' <summary>
     ''' Count is accepted from 0 to 4. A Count of 0 passes here, but CalculateCountback rejects
     ''' fewer than 1 period, so bPivotBars then returns False and nothing is produced.
@@ -140,11 +148,11 @@ Public Class CGuppyCBL
                                     oPlot.PlotPriceLine(nEndRecCB, fStart, nEndRecCB, fEnd, .manLineColor(0), .manLineStyle(0), .manLineWidth(0))
                                     ' The dotted segment runs back to the bar the new level was
                                     ' taken from.
-                                    oPlot.PlotPriceLine(nPivot, fEnd, nEndRecCB, fEnd, .manLineColor(0), enuLineStyle.Dot, .manLineWidth(0))
+                                    oPlot.PlotPriceLine(nPivot, fEnd, nEndRecCB, fEnd, .manLineColor(0), enuLineStyle.enuLineStyleDot, .manLineWidth(0))
                                 ElseIf anPivotDir(nEndRec) = -1 Then
                                     oPlot.PlotPriceLine(nEndRec, fStart, nEndRecCB, fStart, .manLineColor(1), .manLineStyle(1), .manLineWidth(1))
                                     oPlot.PlotPriceLine(nEndRecCB, fStart, nEndRecCB, fEnd, .manLineColor(1), .manLineStyle(1), .manLineWidth(1))
-                                    oPlot.PlotPriceLine(nPivot, fEnd, nEndRecCB, fEnd, .manLineColor(1), enuLineStyle.Dot, .manLineWidth(1))
+                                    oPlot.PlotPriceLine(nPivot, fEnd, nEndRecCB, fEnd, .manLineColor(1), enuLineStyle.enuLineStyleDot, .manLineWidth(1))
                                 End If
                                 fStart = fEnd
                                 nEndRec = nEndRecCB

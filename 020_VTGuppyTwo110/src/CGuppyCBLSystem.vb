@@ -8,6 +8,15 @@ Imports ZenveLor
 Public Class CGuppyCBLSystem
 	Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Guppy CBL System", "GuppyCBL", "Buys and sells on pivot reversals confirmed by Guppy countback lines.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, "Count", enuParamType.enuParamTypeInteger, 3)
+        InitializeParameters(1, "Use Threshold", enuParamType.enuParamTypeBoolean, 0)
+        InitializeParameterDisplaySettings(0, 0, 4)
+        InitializeDisplaySettings(3, New String() {"Buy Level", "Sell Level", "Pivot"})
+    End Sub
+
     ''' <summary>
     ''' Only ParameterValue(0), the countback count, is checked, and 0 to 4 inclusive pass. If an
     ''' exception is logged, the function returns its default False.
@@ -48,8 +57,8 @@ Public Class CGuppyCBLSystem
 
             ' Unlike CreateSignals, every bar can get a signal here, including the first 100.
             For lRec = 0 To lEndRec
-                If afPivotArr(lRec) > 0 Then oSignals.AddSignal(enuSignals.NSBuy, lRec)
-                If afPivotArr(lRec) < 0 Then oSignals.AddSignal(enuSignals.NSSell, lRec)
+                If afPivotArr(lRec) > 0 Then oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
+                If afPivotArr(lRec) < 0 Then oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             Next lRec
 
         Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
@@ -77,8 +86,8 @@ Public Class CGuppyCBLSystem
             ' The loop runs to the last bar, but signals are added only for bars from nStartRec to
             ' nEndRec.
             For lRec = StartRec To lEndRec
-                If (afPivotArr(lRec) > 0) And (lRec >= nStartRec) And (lRec <= nEndRec) Then oSignals.AddSignal(enuSignals.NSBuy, lRec)
-                If (afPivotArr(lRec) < 0) And (lRec >= nStartRec) And (lRec <= nEndRec) Then oSignals.AddSignal(enuSignals.NSSell, lRec)
+                If (afPivotArr(lRec) > 0) And (lRec >= nStartRec) And (lRec <= nEndRec) Then oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
+                If (afPivotArr(lRec) < 0) And (lRec >= nStartRec) And (lRec <= nEndRec) Then oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             Next lRec
 
         Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CGuppyFixedCBLStop
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Guppy Fixed CBL Stop", "GuppyFixedCBL", "Stop fixed at entry at the countback line of the entry bar.")
+        InitializeParameters(0, "Count", enuParamType.enuParamTypeInteger, 3)
+        InitializeDisplaySettings(1, New String() {"Fixed CBL Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, True, True, False, INSStops.enuEntryCalcOptions.enuHighLow, False)
+    End Sub
+
     ''' <summary>
     ''' If the stop is not touched, tExitInfo.nExitBar stays as it was passed in. Only an earlier
     ''' touch replaces it and sets nSigExit.
@@ -52,7 +59,7 @@ Public Class CGuppyFixedCBLStop
                     If afLow(lRec) <= tExitInfo.fCurrentLossLevel Then
                         ' Exit found
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.sigActiveFixedCBLStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                 Next lRec
@@ -67,7 +74,7 @@ Public Class CGuppyFixedCBLStop
                     If afHigh(lRec) >= tExitInfo.fCurrentLossLevel Then
                         ' Exit found
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.sigActiveFixedCBLStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                 Next lRec

@@ -8,6 +8,14 @@ Imports ZenveLor
 ''' </summary>
 Public Class CGuppyTVLStop
 	Inherits CStopBase
+
+	Public Sub New()
+		InitializeDescription("Guppy TVL Stop", "GuppyTVL", "Stop that trails the fast exponential average once it has crossed above the slow one (long) or below it (short).")
+		InitializeParameters(0, "Fast EMA Periods", enuParamType.enuParamTypePeriod, 10)
+		InitializeParameters(1, "Slow EMA Periods", enuParamType.enuParamTypePeriod, 30)
+		InitializeDisplaySettings(2, New String() {"Trailing Stop", "Initial Stop"})
+		InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+	End Sub
 	
 #Region " CalculateExit "
 	Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As ZenveLor.CNSDPBase, _
@@ -85,7 +93,7 @@ Public Class CGuppyTVLStop
 							' On a hit the exit bar moves back to this bar. Without a hit,
 							' nExitBar keeps its incoming value.
 							.nExitBar = lRec
-							.nSigExit = ZenveLor.enuStops.STP_CBL
+							.nSigExit = ZenveLor.enuStops.enuStopProfitTrail
 							
 							Exit Sub
 						End If
@@ -111,7 +119,7 @@ Public Class CGuppyTVLStop
 						
 						If afHigh(lRec) >= .fCurrentLossLevel And .bActive Then
 							.nExitBar = lRec
-							.nSigExit = ZenveLor.enuStops.STP_CBL
+							.nSigExit = ZenveLor.enuStops.enuStopProfitTrail
 							
 							Exit Sub
 						End If

@@ -7,6 +7,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CGuppyTrailingCBLStop
 	Inherits CStopBase
+
+	Public Sub New()
+		InitializeDescription("Guppy Trailing CBL Stop", "GuppyTrailingCBL", "Stop that trails the countback line, moved only on bars that set a new extreme since entry.")
+		InitializeParameters(0, "Count", enuParamType.enuParamTypeInteger, 3)
+		InitializeDisplaySettings(1, New String() {"Trailing CBL Stop"})
+		InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, True, True, False, INSStops.enuEntryCalcOptions.enuHighLow, False)
+	End Sub
 	
 #Region "	CalculateExit "
 	
@@ -82,7 +89,7 @@ Public Class CGuppyTrailingCBLStop
 					
 					If avTestedLow(lRec) <= fStopLevel Then
 						tExitInfo.nExitBar = lRec
-						tExitInfo.nSigExit = ZenveLor.enuStops.STP_CBL
+						tExitInfo.nSigExit = ZenveLor.enuStops.enuStopProfitTrail
 						' bActive is set only on a hit. Without a hit, tExitInfo is left as
 						' passed in.
 						tExitInfo.bActive = True
@@ -113,7 +120,7 @@ Public Class CGuppyTrailingCBLStop
 					
 					If avTestedHigh(lRec) >= fStopLevel Then
 						tExitInfo.nExitBar = lRec
-						tExitInfo.nSigExit = ZenveLor.enuStops.STP_CBL
+						tExitInfo.nSigExit = ZenveLor.enuStops.enuStopProfitTrail
 						tExitInfo.bActive = True
 						
 						Exit Sub

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CFixedRiskSimMethod
     Inherits CSimulationMethodBase
 
+    Public Sub New()
+        InitializeDescription("Fixed Risk", "FixedRisk", "Sizes each position so that a stop of a number of ATRs risks a fixed percent of equity.")
+        InitializeParameters(0, "Risk Percent", enuParamType.enuParamTypeFloat, 1)
+        InitializeParameters(1, "Stop ATRs", enuParamType.enuParamTypeFloat, 2)
+        InitializeParameters(2, "ATR Periods", enuParamType.enuParamTypePeriod, 20)
+    End Sub
+
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
 
         Const csPROCEDURE As String = "CFixedRiskSimMethod::CalculateInvestment"
@@ -40,10 +47,10 @@ Public Class CFixedRiskSimMethod
 
     Private Function CalculateRisk(ByVal oDP As ZenveLor.CNSDPBase, ByVal nEntryRec As Integer, ByVal nATRPeriods As Integer, ByVal fATRs As Single) As Single
 
-        If (oDP.SymbolType = ZenveLor.enuSymbolType.Stock) Or (oDP.SymbolType = ZenveLor.enuSymbolType.Future) Then
+        If (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock) Or (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture) Then
             ' ATR is taken from the bar before entry, so the entry bar's range is not counted.
             CalculateRisk = oDP.ATREx(nEntryRec - 1, nATRPeriods) * fATRs
-        ElseIf (oDP.SymbolType = ZenveLor.enuSymbolType.Forex) Or (oDP.SymbolType = ZenveLor.enuSymbolType.Index) Or (oDP.SymbolType = ZenveLor.enuSymbolType.[Option]) Then
+        ElseIf (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Or (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeIndex) Or (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption) Then
             ' These symbol types scale the ATR distance by PriceFactor.
             CalculateRisk = CSng(oDP.ProfitData.PriceFactor * fATRs * oDP.ATREx(nEntryRec - 1, nATRPeriods))
         Else
@@ -60,7 +67,7 @@ Public Class CFixedRiskSimMethod
 
             Try
 
-                Return enuPositionUnit.ShareContracts
+                Return enuPositionUnit.enuShares
 
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETrace)
 

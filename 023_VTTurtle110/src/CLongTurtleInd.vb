@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CLongTurtleInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Turtle Trade Long Indicator", "TTLong", "Profit of the last closed long turtle trade: entry on a close above the entry channel high, exit on a close below the exit channel low or the ATR stop.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(0, "Entry Periods", enuParamType.enuParamTypePeriod, 55)
+        InitializeParameters(1, "Exit Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeParameters(2, "Exit Size", enuParamType.enuParamTypeFloat, 2)
+        InitializeParameters(3, "ATR Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeDisplaySettings(1, New String() {"Last Trade"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotExBase, ByVal oSignals As ZenveLor.CVoteLineBase)
 
         Const csPROCEDURE As String = "CLongTurtleInd::PlotIndicator"

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class COriginalTurtle
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Original Turtle", "Turtle", "Channel breakout: long when the close first rises above the highest high of the channel, short when it first falls below the lowest low.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, "Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeDisplaySettings(2, New String() {"Upper Channel", "Lower Channel"})
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
 
         Const csPROCEDURE As String = "COriginalTurtle::CreatePlot"
@@ -98,10 +105,10 @@ Public Class COriginalTurtle
             If (oDP.ArrClose(nLoop) > adwHighest(nLoop - 1)) And (oDP.ArrClose(nLoop - 1) <= adwHighest(nLoop - 2)) Then
                 ' Fires only on the bar where the close first moves above the prior bar's upper
                 ' channel. The check on the previous close stops repeats while price stays above.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.BuyOnStop, nLoop)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nLoop)
             ElseIf (oDP.ArrClose(nLoop) < adwLowest(nLoop - 1)) And (oDP.ArrClose(nLoop - 1) >= adwLowest(nLoop - 2)) Then
                 ' Checked only when no buy fired on this bar, so one bar never gets both signals.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.SellOnStop, nLoop)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, nLoop)
             End If
 
         Next nLoop

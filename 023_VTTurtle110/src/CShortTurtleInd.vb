@@ -9,6 +9,16 @@ Imports ZenveLor.modOTError
 Public Class CShortTurtleInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Turtle Trade Short Indicator", "TTShort", "Profit of the last closed short turtle trade: entry on a close below the entry channel low, exit on a close above the exit channel high or the ATR stop.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(0, "Entry Periods", enuParamType.enuParamTypePeriod, 55)
+        InitializeParameters(1, "Exit Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeParameters(2, "Exit Size", enuParamType.enuParamTypeFloat, 2)
+        InitializeParameters(3, "ATR Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeDisplaySettings(1, New String() {"Last Trade"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         'Plots the last trade indicator together with its high/low range
         '\Params: 0: EntryPeriods, 1: ExitPeriods, 2: ExitSize, 3: ATRPeriods

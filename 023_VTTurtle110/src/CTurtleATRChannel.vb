@@ -9,6 +9,16 @@ Imports ZenveLor.modOTError
 Public Class CTurtleATRChannel
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Turtle ATR Channel", "TurtleATR", "Long when the close crosses above the moving average plus a multiple of the ATR, short when it crosses below the average less another multiple.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, "Periods", enuParamType.enuParamTypePeriod, 350)
+        InitializeParameters(1, "Upper Multiplier", enuParamType.enuParamTypeFloat, 7)
+        InitializeParameters(2, "Lower Multiplier", enuParamType.enuParamTypeFloat, 3)
+        InitializeParameters(3, "ATR Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeDisplaySettings(3, New String() {"Average", "Upper Band", "Lower Band"})
+    End Sub
+
 
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 4 parameters are:
@@ -99,9 +109,9 @@ Public Class CTurtleATRChannel
             ' it, so a run of closes above the band signals once. At most one signal is given per
             ' bar, and long is tested first.
             If oDP.ArrClose(nCount) > afUpper(nCount) And oDP.ArrClose(nCount - 1) <= afUpper(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOLONG, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nCount)
             ElseIf oDP.ArrClose(nCount) < afLower(nCount) And oDP.ArrClose(nCount - 1) >= afLower(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOSHORT, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nCount)
             End If
         Next nCount
 

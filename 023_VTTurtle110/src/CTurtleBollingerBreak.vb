@@ -9,6 +9,14 @@ Imports ZenveLor.modOTError
 Public Class CTurtleBollingerBreak
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Turtle Bollinger Breakout", "TurtleBB", "Long when the close crosses above the upper Bollinger band, short when it crosses below the lower band.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, "Periods", enuParamType.enuParamTypePeriod, 350)
+        InitializeParameters(1, "StDev Multiplier", enuParamType.enuParamTypeFloat, 2.5)
+        InitializeDisplaySettings(3, New String() {"Average", "Upper Band", "Lower Band"})
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
         '\Params: 0: Numer of Periods, 1: StDev Multiplier
@@ -94,9 +102,9 @@ Public Class CTurtleBollingerBreak
             ' Only the bar where the close moves from at-or-inside to beyond a band signals. At
             ' most one signal is given per bar, and long is tested first.
             If oDP.ArrClose(nCount) > afUpper(nCount) And oDP.ArrClose(nCount - 1) <= afUpper(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOLONG, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nCount)
             ElseIf oDP.ArrClose(nCount) < afLower(nCount) And oDP.ArrClose(nCount - 1) >= afLower(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOSHORT, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nCount)
             End If
         Next nCount
 

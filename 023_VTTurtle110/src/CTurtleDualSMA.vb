@@ -8,6 +8,14 @@ Imports ZenveLor.modOTError
 Public Class CTurtleDualSMA
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Turtle Dual Moving Average", "TurtleSMA", "Long when the first simple moving average crosses above the second, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(0, "First Periods", enuParamType.enuParamTypePeriod, 100)
+        InitializeParameters(1, "Second Periods", enuParamType.enuParamTypePeriod, 350)
+        InitializeDisplaySettings(2, New String() {"First Average", "Second Average"})
+    End Sub
+
 
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
@@ -86,9 +94,9 @@ Public Class CTurtleDualSMA
             ' the current bar give no signal, while equality on the prior bar counts as the
             ' starting side.
             If afSMA1(nCount) > afSMA2(nCount) And afSMA1(nCount - 1) <= afSMA2(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOLONG, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nCount)
             ElseIf afSMA1(nCount) < afSMA2(nCount) And afSMA1(nCount - 1) >= afSMA2(nCount - 1) Then
-                oSignals.AddSignal(enuSignals.GOSHORT, nCount)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nCount)
             End If
         Next nCount
 

@@ -8,6 +8,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CTurtleStop
     Inherits ZenveLor.CStopBase
+
+    Public Sub New()
+        InitializeDescription("Turtle Stop", "TurtleStop", "Exits longs through the lowest low and shorts through the highest high of the lookback.")
+        InitializeParameters(0, "Lookback", enuParamType.enuParamTypePeriod, 10)
+        InitializeDisplaySettings(1, New String() {"Turtle Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, True, False, INSStops.enuEntryCalcOptions.enuHighLow, False)
+    End Sub
     ''' <summary>
     ''' Scans from lEntryRec through tExitInfo.nExitBar. On a hit it overwrites nExitBar and
     ''' nSigExit; otherwise both are left as passed in and the loss levels hold the last bar
@@ -61,7 +68,7 @@ Public Class CTurtleStop
                     ' Touching the level counts as a hit, not only crossing it.
                     If afLast(lBar) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lBar
-                        tExitInfo.nSigExit = enuStops.Turtle
+                        tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                         GoTo ExitProc
                     End If
                 Next lBar
@@ -80,7 +87,7 @@ Public Class CTurtleStop
                     tExitInfo.fNextLossLevel = RoundLevel(fHigh(lBar), oDP.TickSize)
                     If afLast(lBar) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lBar
-                        tExitInfo.nSigExit = enuStops.Turtle
+                        tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                         GoTo ExitProc
                     End If
                 Next lBar

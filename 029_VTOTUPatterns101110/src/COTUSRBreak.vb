@@ -4,6 +4,14 @@ Imports ZenveLor
 Public Class COTUSRBreak
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("SRBreak", "SRBreak", "Percent by which the close breaks above the Donchian channel high or below its low, where that edge has not moved over the last Periods / Divisor bars.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(0, "Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeParameters(1, "Divisor", enuParamType.enuParamTypeFloat, 4)
+        InitializeDisplaySettings(1, New String() {"SR Break"})
+    End Sub
+
 #Region "Methods"
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sErrorString As String = String.Empty

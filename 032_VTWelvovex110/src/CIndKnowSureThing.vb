@@ -12,6 +12,17 @@ Public Class CIndKnowSureThing
    Inherits ZenveLor.CIndicatorBase
    Private oIndicators2 As CIndicators2Lib
 
+   Public Sub New()
+      InitializeDescription("Know Sure Thing", "KST", "Know Sure Thing: four rates of change of the close, each smoothed by a simple moving average, summed with weights one to four.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+      InitializeParameters(6, New String() {"ROC 1", "ROC 2", "ROC 3", "ROC 4", "SMA 1", "SMA 2"}, _
+         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+         New Single() {10, 15, 20, 30, 9, 6})
+      InitializeOptimization(New Single() {1, 1, 1, 1, 1, 1}, New Single() {50, 50, 50, 50, 50, 50}, New Single() {1, 1, 1, 1, 1, 1}, New Boolean(5) {})
+      InitializeDisplaySettings(1, New String() {"Know Sure Thing"})
+      oIndicators2 = New CIndicators2Lib
+   End Sub
+
    ''' <summary>
    ''' Stops at the first parameter below 3, sets its message and returns False. The template lets
    ''' each value go down to 1, so 1 and 2 can be chosen but are rejected here.

@@ -12,6 +12,17 @@ Public Class CIndKnowSureThingHistogram
    Inherits ZenveLor.CIndicatorBase
    Private oIndicators2 As CIndicators2Lib
 
+   Public Sub New()
+      InitializeDescription("Know Sure Thing Histogram", "KSTH", "Difference between two exponential moving averages of the Know Sure Thing line.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+      InitializeParameters(8, New String() {"KST ROC 1", "KST ROC 2", "KST ROC 3", "ROC 4", "SMA 1", "SMA 2", "HG Period 1", "HG Period 2"}, _
+         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+         New Single() {10, 15, 20, 30, 9, 6, 13, 13})
+      InitializeOptimization(New Single() {1, 1, 1, 1, 1, 1, 1, 1}, New Single() {50, 50, 50, 50, 50, 50, 50, 50}, New Single() {1, 1, 1, 1, 1, 1, 1, 1}, New Boolean(7) {})
+      InitializeDisplaySettings(1, New String() {"Know Sure Thing Hist"})
+      oIndicators2 = New CIndicators2Lib
+   End Sub
+
    ''' <summary>
    ''' Stops at the first parameter below 1, sets its message and returns False. The six line
    ''' parameters can pass here with 1 or 2 and still produce no output, because PlotIndicator

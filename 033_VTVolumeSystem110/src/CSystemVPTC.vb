@@ -11,6 +11,15 @@ Imports ZenveLor
 Public Class CSystemVPTC
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Volume Price Trend Crossover", "VPTC", "Signals when the short moving average of the volume price trend crosses its long moving average.")
+        InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(0, "VPT Periods", enuParamType.enuParamTypePeriod, 10)
+        InitializeParameters(1, "Short Average", enuParamType.enuParamTypePeriod, 3)
+        InitializeParameters(2, "Long Average", enuParamType.enuParamTypePeriod, 9)
+        InitializeDisplaySettings(2, New String() {"Short Average", "Long Average"})
+    End Sub
+
 
     ''' -----------------------------------------------------------------------------------
     ''' <summary>Return the number of bars before this system returns valid signals.</summary>

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public Class CSystemVPTD
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Volume Price Trend Divergence", "VPTD", "Signals a trend reversal when the volume price trend diverges from the price at its zigzag peaks or valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(0, "VPT Periods", enuParamType.enuParamTypePeriod, 14)
+        InitializeParameters(1, "Zigzag Percent", enuParamType.enuParamTypeFloat, 25)
+        InitializeParameters(2, "Divergence Periods", enuParamType.enuParamTypePeriod, 50)
+        InitializeDisplaySettings(2, New String() {"VPT", "Divergence"})
+    End Sub
+
 
     ''' -----------------------------------------------------------------------------------
     ''' <summary>Return the number of bars before this system returns valid signals.</summary>

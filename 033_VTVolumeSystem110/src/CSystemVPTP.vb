@@ -13,6 +13,14 @@ Imports ZenveLor
 Public Class CSystemVPTP
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Volume Price Trend Peaks", "VPTP", "Signals at zigzag peaks (sell) and valleys (buy) of the volume price trend that lie beyond a percent of the volume average.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, "VPT Periods", enuParamType.enuParamTypePeriod, 14)
+        InitializeParameters(1, "Bound Percent", enuParamType.enuParamTypeFloat, 50)
+        InitializeDisplaySettings(4, New String() {"VPT", "Upper Bound", "Lower Bound", "Zigzag"})
+    End Sub
+
 
     ''' -----------------------------------------------------------------------------------
     ''' <summary>Volume Moving Average Periods</summary>

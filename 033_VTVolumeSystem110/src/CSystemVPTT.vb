@@ -15,6 +15,15 @@ Imports ZenveLor
 Public Class CSystemVPTT
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Volume Price Trend Bounds", "VPTT", "Buys when the volume price trend crosses above a percent of the volume average, sells when it crosses below the negative of it.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, "VPT Periods", enuParamType.enuParamTypePeriod, 10)
+        InitializeParameters(1, "Volume Average Periods", enuParamType.enuParamTypePeriod, 20)
+        InitializeParameters(2, "Bound Percent", enuParamType.enuParamTypeFloat, 25)
+        InitializeDisplaySettings(3, New String() {"VPT", "Upper Bound", "Lower Bound"})
+    End Sub
+
 
     ''' -----------------------------------------------------------------------------------
     ''' <summary>Return the number of bars before this system returns valid signals.</summary>

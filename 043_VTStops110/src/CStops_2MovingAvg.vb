@@ -4,6 +4,13 @@ Imports ZenveLor
 Public Class CStops_2MovingAvg
 
     Inherits ZenveLor.CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Two Moving Average Stop", "2 Moving Avg", "Trails a cushion beyond the short moving average once the long moving average turns against the trade.")
+        InitializeParameters(5, New String() {"Long Period", "Short Period", "Maximum Bars", "Cushion", "ATR Period"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {20, 5, 0, 1, 14})
+        InitializeDisplaySettings(3, New String() {"Stop", "Inactive Stop", "Long Moving Average"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 
     ''' <summary>
@@ -24,25 +31,25 @@ Public Class CStops_2MovingAvg
 
                 Select Case mnUnit
 
-                    Case enuPriceUnit.PriceUnits
+                    Case enuPriceUnit.enuPriceUnitPoints
 
                         sTemp = "Two Moving Average Stop using " & mafParamValue(0).ToString & " and " & _
                                 mafParamValue(1).ToString & " period moving averages, and a cushion of " & _
                             mafParamValue(3).ToString & " points."
 
-                    Case enuPriceUnit.PercentUnits
+                    Case enuPriceUnit.enuPriceUnitPercent
 
                         sTemp = "Two Moving Average Stop using " & mafParamValue(0).ToString & " and " & _
                                 mafParamValue(1).ToString & " period moving averages, and a cushion of " & _
                             mafParamValue(3).ToString & " percent."
 
-                    Case enuPriceUnit.MultipleUnits
+                    Case enuPriceUnit.enuPriceUnitATR
 
                         sTemp = "Two Moving Average Stop using " & mafParamValue(0).ToString & " and " & _
                                 mafParamValue(1).ToString & " period moving averages, and a cushion of " & _
                             mafParamValue(3).ToString & " ATR."
 
-                    Case enuPriceUnit.PIPUnits
+                    Case enuPriceUnit.enuPriceUnitPip
 
                         sTemp = "Two Moving Average Stop using " & mafParamValue(0).ToString & " and " & _
                                 mafParamValue(1).ToString & " period moving averages, and a cushion of " & _
@@ -102,7 +109,7 @@ Public Class CStops_2MovingAvg
 
             ' An ATR cushion needs a positive ATR period in mafParamValue(4); without one nothing
             ' is computed.
-            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.MultipleUnits Then Exit Sub
+            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             Dim bActive As Boolean = mbActive
 
@@ -140,21 +147,21 @@ Public Class CStops_2MovingAvg
 
             End If
 
-            ' LimitOrderClose keeps the caller's fEntryValue; the other options replace it from
+            ' enuEntry keeps the caller's fEntryValue; the other options replace it from
             ' the entry bar or the bar before it.
             Select Case mnEntryCalcOption
 
-                Case INSStops.enuEntryCalcOptions.LimitOrderClose
+                Case INSStops.enuEntryCalcOptions.enuEntry
 
-                Case INSStops.enuEntryCalcOptions.LimitOrderOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
 
                     fEntryValue = oDP.Open(lEntryRec)
 
-                Case INSStops.enuEntryCalcOptions.MarketOrderClose
+                Case INSStops.enuEntryCalcOptions.enuClose
 
                     fEntryValue = oDP.Close(lEntryRec - 1)
 
-                Case INSStops.enuEntryCalcOptions.MarketOrderOpen
+                Case INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
 
@@ -238,7 +245,7 @@ Public Class CStops_2MovingAvg
 
                                 tExitInfo.nExitBar = i
 
-                                tExitInfo.nSigExit = enuStops.TwoMovingAverageStop
+                                tExitInfo.nSigExit = enuStops.enuStop2MovAvgXOver
 
                                 Exit For
 
@@ -289,7 +296,7 @@ Public Class CStops_2MovingAvg
 
                                 tExitInfo.nExitBar = i
 
-                                tExitInfo.nSigExit = enuStops.TwoMovingAverageStop
+                                tExitInfo.nSigExit = enuStops.enuStop2MovAvgXOver
 
                                 Exit For
 
@@ -345,17 +352,17 @@ Public Class CStops_2MovingAvg
 
         afParam(0) = mafParamValue(0) 'long avg
 
-        afParam(1) = enuPriceType.Close
+        afParam(1) = enuPrice.enuClose
 
-        oData = oDPCJ.GetDPCalculation(enuDPCalculationType.MovingAvg, enuTerm.Whole, afParam)
+        oData = oDPCJ.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, enuTerm.enuTermNone, afParam)
 
         afMovAvgLong = oData.ArraySingleData(0)
 
         afParam(0) = mafParamValue(1) 'short avg
 
-        afParam(1) = enuPriceType.Close
+        afParam(1) = enuPrice.enuClose
 
-        oData = oDPCJ.GetDPCalculation(enuDPCalculationType.MovingAvg, enuTerm.Whole, afParam)
+        oData = oDPCJ.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, enuTerm.enuTermNone, afParam)
 
         afMovAvgShort = oData.ArraySingleData(0)
 
@@ -386,7 +393,7 @@ Public Class CStops_2MovingAvg
 
             If lEntryRec <= 0 Then Exit Sub
 
-            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.MultipleUnits Then Exit Sub
+            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             If mbUseClosePrice Then
 
@@ -404,17 +411,17 @@ Public Class CStops_2MovingAvg
 
             Select Case mnEntryCalcOption
 
-                Case INSStops.enuEntryCalcOptions.LimitOrderClose
+                Case INSStops.enuEntryCalcOptions.enuEntry
 
-                Case INSStops.enuEntryCalcOptions.LimitOrderOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
 
                     fEntryValue = oDP.Open(lEntryRec)
 
-                Case INSStops.enuEntryCalcOptions.MarketOrderClose
+                Case INSStops.enuEntryCalcOptions.enuClose
 
                     fEntryValue = oDP.Close(lEntryRec - 1)
 
-                Case INSStops.enuEntryCalcOptions.MarketOrderOpen
+                Case INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
 
@@ -453,7 +460,7 @@ Public Class CStops_2MovingAvg
 
             ' This converts the point cushion back into the unit of mafParamValue(3), mirroring
             ' GetStop. Worked example, percent: a cushion of 1.5 on entry 50 gives 3.
-            If mnUnit = enuPriceUnit.MultipleUnits Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(4))
 
@@ -464,11 +471,11 @@ Public Class CStops_2MovingAvg
 
                 End If
 
-            ElseIf mnUnit = enuPriceUnit.PercentUnits Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
 
                 mafParamValue(3) = 100 * fCushion / fEntryValue
 
-            ElseIf mnUnit = enuPriceUnit.PIPUnits AndAlso oDP.SymbolType = enuSymbolType.ForeignExchange Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
 
                 mafParamValue(3) = fCushion / CSng(oDP.ProfitData.Pip)
 
@@ -574,7 +581,7 @@ Public Class CStops_2MovingAvg
 
         Dim fMove As Single
 
-        If mnUnit = enuPriceUnit.MultipleUnits Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
             ' ATR is taken on the bar before lEntryRec, so the bar being stopped does not feed its
             ' own cushion.
@@ -593,12 +600,12 @@ Public Class CStops_2MovingAvg
             End If
 
 
-        ElseIf mnUnit = enuPriceUnit.PercentUnits Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
 
             ' Worked example: entry 50 and a cushion of 4 percent give a move of 2.
             fMove = fEntryValue * mafParamValue(3) / 100
 
-        ElseIf mnUnit = enuPriceUnit.PIPUnits AndAlso oDP.SymbolType = enuSymbolType.ForeignExchange Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
 
             ' PIPs apply only to foreign exchange symbols; any other symbol takes the cushion as
             ' plain points through the Else branch.
@@ -673,7 +680,7 @@ Public Class CStops_2MovingAvg
 
             If oDP.NumRec <= 0 Then Exit Sub
 
-            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.MultipleUnits Then Exit Sub
+            If mafParamValue(4) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             If mbUseClosePrice Then
 
@@ -720,17 +727,17 @@ Public Class CStops_2MovingAvg
 
                         Select Case mnEntryCalcOption
 
-                            Case INSStops.enuEntryCalcOptions.LimitOrderClose
+                            Case INSStops.enuEntryCalcOptions.enuEntry
 
-                            Case INSStops.enuEntryCalcOptions.LimitOrderOpen
+                            Case INSStops.enuEntryCalcOptions.enuOpen
 
                                 fEntryValue = oDP.Open(lEstEntryRec)
 
-                            Case INSStops.enuEntryCalcOptions.MarketOrderClose
+                            Case INSStops.enuEntryCalcOptions.enuClose
 
                                 fEntryValue = oDP.Close(lEstEntryRec - 1)
 
-                            Case INSStops.enuEntryCalcOptions.MarketOrderOpen
+                            Case INSStops.enuEntryCalcOptions.enuHighLow
 
                                 If bLong Then
 

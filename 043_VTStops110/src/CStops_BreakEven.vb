@@ -8,6 +8,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CStops_BreakEven
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Break Even Stop", "Break Even", "Once price reaches a profit threshold, holds the stop at a set distance on the profit side of entry.")
+        InitializeParameters(4, New String() {"Threshold", "Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {2, 0, 14, 0})
+        InitializeDisplaySettings(2, New String() {"Stop", "Threshold"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, True)
+    End Sub
+
 #If Not VTTSVS = 1 Then
     Public Overrides ReadOnly Property Summary As String
         Get
@@ -16,13 +23,13 @@ Public Class CStops_BreakEven
                 ' Only the unit suffix differs between the cases. On an exception the Get logs it
                 ' and returns Nothing.
                 Select Case mnUnit
-                    Case enuPriceUnit.ptPoints
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Break Even Stop with a threshold of " & mafParamValue(0).ToString & " points, and a stop of " & mafParamValue(1).ToString & " points."
-                    Case enuPriceUnit.ptPercent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return "Break Even Stop with a threshold of " & mafParamValue(0).ToString & " percent, and a stop of " & mafParamValue(1).ToString & " percent."
-                    Case enuPriceUnit.ptATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return "Break Even Stop with a threshold of " & mafParamValue(0).ToString & " ATR, and a stop of " & mafParamValue(1).ToString & " ATR."
-                    Case enuPriceUnit.ptPIPs
+                    Case enuPriceUnit.enuPriceUnitPip
                         Return "Break Even Stop with a threshold of " & mafParamValue(0).ToString & " PIPs, and a stop of " & mafParamValue(1).ToString & " PIPs."
                     Case Else
                         Return "Break Even Stop with a threshold of " & mafParamValue(0).ToString & ", and a stop of " & mafParamValue(1).ToString & "."
@@ -53,7 +60,7 @@ Public Class CStops_BreakEven
             ' Entry must be at least bar 1, because some entry options read the bar before it.
             If lEntryRec <= 0 Then Exit Sub
             ' In ATR mode a non-positive period cannot produce an ATR, so no exit is evaluated.
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ptATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             ' With mbActive set, the stop is live from the entry bar without waiting for the
             ' threshold.
@@ -92,12 +99,12 @@ Public Class CStops_BreakEven
             ' These options replace the passed entry price. The previous-bar options read
             ' lEntryRec - 1.
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eoExcludeTodaysHighLow, INSStops.enuEntryCalcOptions.eoClosePriceOnSignalDate
-                Case INSStops.enuEntryCalcOptions.eoOpenPriceOnNextBar
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndOfPreviuosBar
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndPreviuosBarSTD
+                Case INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
@@ -119,7 +126,7 @@ Public Class CStops_BreakEven
                         ' the stop can fire is the bar after activation.
                         If afStopLow(i) <= tExitInfo.fCurrentLossLevel Then
                             tExitInfo.nExitBar = i
-                            tExitInfo.nSigExit = enuStops.stLoss
+                            tExitInfo.nSigExit = enuStops.enuStopBreakEven
                             Exit For
                         End If
                     Else
@@ -136,7 +143,7 @@ Public Class CStops_BreakEven
                     If tExitInfo.bActive Then
                         If afStopHigh(i) >= tExitInfo.fCurrentLossLevel Then
                             tExitInfo.nExitBar = i
-                            tExitInfo.nSigExit = enuStops.stLoss
+                            tExitInfo.nSigExit = enuStops.enuStopBreakEven
                             Exit For
                         End If
                     Else
@@ -163,15 +170,15 @@ Public Class CStops_BreakEven
         Dim fATR As Single
         Try
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ptATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eoExcludeTodaysHighLow, INSStops.enuEntryCalcOptions.eoClosePriceOnSignalDate
-                Case INSStops.enuEntryCalcOptions.eoOpenPriceOnNextBar
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndOfPreviuosBar
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndPreviuosBarSTD
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
                     Else
@@ -187,7 +194,7 @@ Public Class CStops_BreakEven
                 fStopValue = fEntryValue - fStopLevel
             End If
 
-            If mnUnit = enuPriceUnit.ptATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
                 ' ATR outside the +/-1E38 range or not positive counts as undefined, and the
@@ -197,9 +204,9 @@ Public Class CStops_BreakEven
                 Else
                     'undefined ATR
                 End If
-            ElseIf mnUnit = enuPriceUnit.ptPercent Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(1) = 100 * fStopValue / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.ptPIPs AndAlso oDP.SymbolType = enuSymbolType.stForex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(1) = fStopValue / oDP.ProfitData.Pip
             Else
                 ' Points, and pips on non-forex symbols, store the raw price distance.
@@ -222,15 +229,15 @@ Public Class CStops_BreakEven
             If lEntryRec <= 0 Then Exit Sub
             ' A non-positive stop level leaves the threshold parameter untouched.
             If fStopLevel <= 0 Then Exit Sub
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ptATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eoExcludeTodaysHighLow, INSStops.enuEntryCalcOptions.eoClosePriceOnSignalDate
-                Case INSStops.enuEntryCalcOptions.eoOpenPriceOnNextBar
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndOfPreviuosBar
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eoPriceAtEndPreviuosBarSTD
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
                     Else
@@ -240,7 +247,7 @@ Public Class CStops_BreakEven
 
             fThresHoldValue = IIf(bLong, fStopLevel - fEntryValue, fEntryValue - fStopLevel)
 
-            If mnUnit = enuPriceUnit.ptATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
@@ -249,9 +256,9 @@ Public Class CStops_BreakEven
                     'undefined ATR
                 End If
 
-            ElseIf mnUnit = enuPriceUnit.ptPercent Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(0) = 100 * fThresHoldValue / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.ptPIPs AndAlso oDP.SymbolType = enuSymbolType.stForex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(0) = fThresHoldValue / oDP.ProfitData.Pip
             Else
                 mafParamValue(0) = fThresHoldValue
@@ -268,7 +275,7 @@ Public Class CStops_BreakEven
     Private Function GetStop(oDP As CNSDPBase, oIndicators As CIndicatorLibBase, bLong As Boolean, lEntryRec As Integer, fEntryValue As Single, ByRef fThresHold As Single) As Single
         Dim fStop As Single
         Dim fATR As Single
-        If mnUnit = enuPriceUnit.ptATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
             ' ATR is taken on the bar before entry, so both distances stay fixed for the whole
             ' trade.
@@ -284,12 +291,12 @@ Public Class CStops_BreakEven
                 fStop = fEntryValue * 0.01F
             End If
 
-        ElseIf mnUnit = enuPriceUnit.ptPercent Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             ' Entry 100 with 5 and 1 percent gives distances of 5 and 1. The levels become 105 and
             ' 101 for a long, 95 and 99 for a short.
             fThresHold = fEntryValue * mafParamValue(0) / 100
             fStop = fEntryValue * mafParamValue(1) / 100
-        ElseIf mnUnit = enuPriceUnit.ptPIPs AndAlso oDP.SymbolType = enuSymbolType.stForex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fThresHold = mafParamValue(0) * oDP.ProfitData.Pip
             fStop = mafParamValue(1) * oDP.ProfitData.Pip
         Else
@@ -338,7 +345,7 @@ Public Class CStops_BreakEven
             'this function must be capable of plotting all the trades correctly
             'and efficiently ie. needs to extract the calculations out of the for loop used in TradeSimulation
             If oDP.NumRec <= 0 Then Exit Sub
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ptATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             If mbUseClosePrice Then
                 afHigh = oDP.ArrClose
                 afLow = oDP.ArrClose
@@ -359,12 +366,12 @@ Public Class CStops_BreakEven
                     If nEndPlot > nStartRec + mafParamValue(3) Then Exit Do
                 End If
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.eoExcludeTodaysHighLow, INSStops.enuEntryCalcOptions.eoClosePriceOnSignalDate
-                    Case INSStops.enuEntryCalcOptions.eoOpenPriceOnNextBar
+                    Case INSStops.enuEntryCalcOptions.enuEntry
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(nStartRec)
-                    Case INSStops.enuEntryCalcOptions.eoPriceAtEndOfPreviuosBar
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(nStartRec - 1)
-                    Case INSStops.enuEntryCalcOptions.eoPriceAtEndPreviuosBarSTD
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong Then
                             fEntryValue = oDP.High(nStartRec - 1)
                         Else

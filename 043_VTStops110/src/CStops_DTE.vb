@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CStops_DTE
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Earnings Stop", "Earnings", "Exits a set number of days before the next earnings date.")
+        InitializeParameters(1, New String() {"Days Before Earnings"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {1})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 #If Not VTTSVS = 1 Then
     Public Overrides ReadOnly Property Summary As String
         Get
@@ -37,7 +43,7 @@ Public Class CStops_DTE
             If mafParamValue(0) < 0 Then Exit Sub
 
             ' Symbols without this fundamental series get no earnings exit.
-            afEarnings = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.OTICDataDTE)
+            afEarnings = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.enuDaysToEarnings)
             If afEarnings Is Nothing Then Exit Sub
 
             ' The stop counts as active even when no bar triggers.
@@ -48,7 +54,7 @@ Public Class CStops_DTE
                 ' With a count of 3 and values 10, 7, 4, 3, the exit falls on the bar holding 3.
                 If afEarnings(i) <= mafParamValue(0) AndAlso afEarnings(i) > 0 Then
                     tExitInfo.nExitBar = i
-                    tExitInfo.nSigExit = enuStops.stEarnings
+                    tExitInfo.nSigExit = enuStops.enuStopUserDefined
                     Exit For
                 End If
             Next

@@ -3,6 +3,13 @@ Option Explicit On
 Imports ZenveLor
 Public Class CStops_Eights
     Inherits ZenveLor.CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Eights Stop", "Eights", "Rule of Eights: raises the stop one band each time price passes the next band.")
+        InitializeParameters(4, New String() {"Band", "ATR Period", "Maximum Bars", "Offset"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {2, 14, 0, 0})
+        InitializeDisplaySettings(2, New String() {"Stop", "Inactive Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
     '''''''''''''''''''''''''''''''''''''''
     '   Properties
@@ -18,13 +25,13 @@ Public Class CStops_Eights
 
             Try
                 Select Case mnUnit
-                    Case ZenveLor.enuPriceUnit.eATRMultiplier
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitATR
                         sRetVal = "Rule of Eights exit with bands of " & mafParamValue(0).ToString & " ATR."
-                    Case ZenveLor.enuPriceUnit.ePercent
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPercent
                         sRetVal = "Rule of Eights exit with bands of " & mafParamValue(0).ToString & " percent."
-                    Case ZenveLor.enuPriceUnit.ePoints
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPoints
                         sRetVal = "Rule of Eights exit with bands of " & mafParamValue(0).ToString & " points."
-                    Case ZenveLor.enuPriceUnit.ePips
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPip
                         sRetVal = "Rule of Eights exit with bands of " & mafParamValue(0).ToString & " PIPs."
                     Case Else
                         sRetVal = "Rule of Eights exit with bands of " & mafParamValue(0).ToString & "."
@@ -78,16 +85,16 @@ Public Class CStops_Eights
             End If
 
             ' ATR mode needs a positive ATR period in parameter 1.
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.eATRMultiplier) Then Exit Sub
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR) Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eCloseOnBarX
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' The given entry value is used as it is
-                Case INSStops.enuEntryCalcOptions.eOpenOnBarX
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eClosePriorBar
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eExtremePriorBar
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong = True Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -156,7 +163,7 @@ Public Class CStops_Eights
                     ' bActive stays False, and the initial loss level is never tested.
                     If (tExitInfo.bActive = True) And (fLowExitSeries(bar) <= tExitInfo.fCurrentLossLevel) Then
                         tExitInfo.nExitBar = bar
-                        tExitInfo.nSigExit = ZenveLor.enuStops.eRuleOf8
+                        tExitInfo.nSigExit = ZenveLor.enuStops.enuStopEights
                         Exit Sub
                     End If
 
@@ -184,7 +191,7 @@ Public Class CStops_Eights
                     tExitInfo.fCurrentLossLevel = tExitInfo.fNextLossLevel
                     If (tExitInfo.bActive = True) And (fHighExitSeries(bar) >= tExitInfo.fCurrentLossLevel) Then
                         tExitInfo.nExitBar = bar
-                        tExitInfo.nSigExit = ZenveLor.enuStops.eRuleOf8
+                        tExitInfo.nSigExit = ZenveLor.enuStops.enuStopEights
                         Exit Sub
                     End If
                     ' The short side mirrors the long one: the high must reach or fall below
@@ -230,7 +237,7 @@ Public Class CStops_Eights
                 Exit Sub
             End If
 
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.eATRMultiplier) Then Exit Sub
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR) Then Exit Sub
 
             If mbUseClosePrice = True Then
                 fHighSeries = oDP.ArrClose()
@@ -241,13 +248,13 @@ Public Class CStops_Eights
             End If
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eCloseOnBarX
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' The given entry value is used as it is
-                Case INSStops.enuEntryCalcOptions.eOpenOnBarX
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eClosePriorBar
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eExtremePriorBar
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong = True Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -337,7 +344,7 @@ Public Class CStops_Eights
                 Exit Sub
             End If
 
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.eATRMultiplier) Then Exit Sub
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR) Then Exit Sub
 
             If mbUseClosePrice = True Then
                 fHighSeries = oDP.ArrClose()
@@ -359,13 +366,13 @@ Public Class CStops_Eights
                 End If
 
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.eCloseOnBarX
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' The trade's entry value is used as it is
-                    Case INSStops.enuEntryCalcOptions.eOpenOnBarX
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(lEntry)
-                    Case INSStops.enuEntryCalcOptions.eClosePriorBar
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(lEntry - 1)
-                    Case INSStops.enuEntryCalcOptions.eExtremePriorBar
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong = True Then
                             fEntryValue = oDP.Low(lEntry - 1)
                         Else
@@ -443,7 +450,7 @@ Public Class CStops_Eights
         Dim fStop As Single
 
 
-        If mnUnit = ZenveLor.enuPriceUnit.eATRMultiplier Then
+        If mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
             ' ATR is taken on the bar before entry, with parameter 1 as its period.
             fAtr = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
             ' An ATR outside ±1E+38, or zero or negative, or a non-positive multiplier, falls
@@ -453,10 +460,10 @@ Public Class CStops_Eights
             Else
                 fStop = fEntryValue * 0.01F
             End If
-        ElseIf mnUnit = ZenveLor.enuPriceUnit.ePercent Then
+        ElseIf mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPercent Then
             ' Entry 80 with parameter 2.5 gives a band of 2.0.
             fStop = (fEntryValue * mafParamValue(0) / 100)
-        ElseIf (mnUnit = ZenveLor.enuPriceUnit.ePips) AndAlso oDP.SymbolType = enuSymbolType.eFX Then
+        ElseIf (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPip) AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fStop = (mafParamValue(0) * CSng(oDP.ProfitData.Pip))
         Else
             fStop = (mafParamValue(0))

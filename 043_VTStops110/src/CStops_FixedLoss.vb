@@ -4,6 +4,13 @@ Option Strict On
 Imports ZenveLor
 
 Public Class CStops_FixedLoss : Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Fixed Loss Stop", "Fixed Loss", "Exits when price moves a fixed distance against the entry.")
+        InitializeParameters(3, New String() {"Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {2, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
     Default Public Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
         Get
             Dim sNativeExceptionInfo As String = String.Empty
@@ -55,7 +62,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
         Dim fStopAdj As Single
         Dim fStopDiff As Single
 
-        If mnUnit = enuPriceUnit.AverageTrueRange Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
 
 
             ' The ATR is read on the bar before entry, with parameter 1 as its period. This is why
@@ -72,10 +79,10 @@ Public Class CStops_FixedLoss : Inherits CStopBase
                 fStopDiff = (fEntryValue * 0.01F)
             End If
 
-        ElseIf mnUnit = enuPriceUnit.Percent Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fStopDiff = (fEntryValue * mafParamValue(0)) / 100.0F
-        ElseIf mnUnit = enuPriceUnit.Pips Then
-            If oDP.SymbolType = enuSymbolType.Forex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+            If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 fStopDiff = (mafParamValue(0) * CSng(oDP.ProfitData.Pip))
             Else
                 fStopDiff = mafParamValue(0)
@@ -127,7 +134,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             ' Parameter 1 is only checked for the ATR unit. A period of zero or less makes ATR
             ' meaningless there.
             If mafParamValue(1) <= 0 Then
-                If mnUnit = enuPriceUnit.AverageTrueRange Then Exit Sub
+                If mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             End If
 
             ' This entry-price choice is repeated in CalculateParamEx and PlotEx. All three must
@@ -135,13 +142,13 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             ' agree. Open uses the entry bar, while Close and ActualPrice use the bar before it.
             Select Case mnEntryCalcOption
 
-                Case INSStops.enuEntryCalcOptions.StopToday
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     'No change
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryActualPrice
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -186,7 +193,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
                     ' nExitBar and nSigExit stay as they came in.
                     If fLows(I) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = I
-                        tExitInfo.nSigExit = enuStops.StopLoss
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                 Next
@@ -194,7 +201,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
                 For I = lEntryRec To lFinalEnd
                     If fHighs(I) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = I
-                        tExitInfo.nSigExit = enuStops.StopLoss
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                 Next
@@ -212,18 +219,18 @@ Public Class CStops_FixedLoss : Inherits CStopBase
         Try
             If lEntryRec <= 0 Then Exit Sub
             If mafParamValue(1) <= 0 Then
-                If mnUnit = enuPriceUnit.AverageTrueRange Then Exit Sub
+                If mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             End If
 
             Select Case mnEntryCalcOption
 
-                Case INSStops.enuEntryCalcOptions.StopToday
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     'No change
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.StopTodayEntryActualPrice
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -236,7 +243,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             ' tick size and this does not, so a round trip may not give the same level back.
             fStopDiff = CSng(IIf(bLong, fEntryValue - fStopLevel, fStopLevel - fEntryValue))
 
-            If mnUnit = enuPriceUnit.AverageTrueRange Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 ' If the ATR is not valid, parameter 0 is left unchanged rather than using the 1%
                 ' fallback that GetStop uses.
@@ -245,13 +252,13 @@ Public Class CStops_FixedLoss : Inherits CStopBase
                 Else
                     Exit Sub
                 End If
-            ElseIf mnUnit = enuPriceUnit.Percent Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 ' For example, a long entry at 100 with a stop at 98 gives 2 percent. An entry
                 ' value of zero gives Infinity or NaN here, because Single division does not
                 ' throw.
                 mafParamValue(0) = (100.0F * fStopDiff) / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.Pips Then
-                If oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     ' Only Forex symbols convert pips by the pip size. Other symbol types treat
                     ' pips as plain points, the same as GetStop does.
                     mafParamValue(0) = fStopDiff / CSng(oDP.ProfitData.Pip)
@@ -289,7 +296,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             If oDP.NumRec <= 0 Then Exit Sub
 
             If mafParamValue(1) <= 0 Then
-                If mnUnit = enuPriceUnit.AverageTrueRange Then Exit Sub
+                If mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             End If
 
             ' bLong comes from each trade, so the above and below overrides must be applied again
@@ -322,13 +329,13 @@ Public Class CStops_FixedLoss : Inherits CStopBase
 
                 Select Case mnEntryCalcOption
 
-                    Case INSStops.enuEntryCalcOptions.StopToday
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         'No change
-                    Case INSStops.enuEntryCalcOptions.StopTodayEntryOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(lEntryRec)
-                    Case INSStops.enuEntryCalcOptions.StopTodayEntryClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(lEntryRec - 1)
-                    Case INSStops.enuEntryCalcOptions.StopTodayEntryActualPrice
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong Then
                             fEntryValue = oDP.Low(lEntryRec - 1)
                         Else
@@ -376,19 +383,19 @@ Public Class CStops_FixedLoss : Inherits CStopBase
 
 
                 Select Case mnUnit
-                    Case enuPriceUnit.AverageTrueRange
+                    Case enuPriceUnit.enuPriceUnitATR
 
                         sSummany = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " ATR."
 
-                    Case enuPriceUnit.Percent
+                    Case enuPriceUnit.enuPriceUnitPercent
 
                         sSummany = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " percent."
 
-                    Case enuPriceUnit.Points
+                    Case enuPriceUnit.enuPriceUnitPoints
 
                         sSummany = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " points."
 
-                    Case enuPriceUnit.Pips
+                    Case enuPriceUnit.enuPriceUnitPip
 
                         sSummany = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " PIPs."
 

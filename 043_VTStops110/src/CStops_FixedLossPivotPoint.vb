@@ -5,12 +5,19 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor
 
 ''' <summary>
-''' Loss stop a cushion beyond the latest eFindFixLoss pivot for mnTerm: below the pivot low for
+''' Loss stop a cushion beyond the latest pivot for mnTerm: below the pivot low for
 ''' longs, above the pivot high for shorts. Parameter 0 is the cushion, 1 the value passed to ATREx,
 ''' 2 an optional bar cap.
 ''' </summary>
 Public Class CStops_FixedLossPivotPoint
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Fixed Loss Pivot Point", "Loss Pivot", "Sets the loss stop a cushion beyond the last pivot of the chosen term before entry.")
+        InitializeParameters(3, New String() {"Cushion", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {0, 14, 0})
+        InitializeDisplaySettings(2, New String() {"Stop", "Pivot"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, enuTerm.enuTermMedium, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 #Region " Overridden COM Interface "
 
@@ -27,30 +34,30 @@ Public Class CStops_FixedLossPivotPoint
                 '-----------------------------------------------------------------------------
 
                 Select Case mnTerm
-                    Case enuTerm.eShort
+                    Case enuTerm.enuTermShort
                         sTERM = "short Term"
-                    Case enuTerm.eMedium
+                    Case enuTerm.enuTermMedium
                         sTERM = "medium Term"
-                    Case enuTerm.eLong
+                    Case enuTerm.enuTermLong
                         sTERM = "long Term"
                     Case Else
                         ' Unknown terms read "? term" rather than failing.
                         sTERM = "? term"
                 End Select
                 Select Case mnUnit
-                    Case enuPriceUnit.ePointUnit
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Fixed Loss Pivot Point (" & sTERM & ")" & _
                                 " with a cushion of " & _
                                 mafParamValue(0).ToString() & " points."
-                    Case enuPriceUnit.ePercentUnit
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return "Fixed Loss Pivot Point (" & sTERM & ")" & _
                                 " with a cushion of " & _
                                 mafParamValue(0).ToString() & " percent."
-                    Case enuPriceUnit.eATRUnit
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return "Fixed Loss Pivot Point (" & sTERM & ")" & _
                                 " with a cushion of " & _
                                 mafParamValue(0).ToString() & " ATR."
-                    Case enuPriceUnit.ePipUnit
+                    Case enuPriceUnit.enuPriceUnitPip
                         Return "Fixed Loss Pivot Point (" & sTERM & ")" & _
                                 " with a cushion of " & _
                                 mafParamValue(0).ToString() & " PIPs."
@@ -114,20 +121,20 @@ Public Class CStops_FixedLossPivotPoint
             '----------------------------------------------------------------------
             If mafParamValue(1) <= 0 Then
                 Exit Sub
-            ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.eATRUnit Then
+            ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eCloseOrders
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' leave fEntryValue as is
-                Case INSStops.enuEntryCalcOptions.eNextOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eNextClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                ' For this stop a long stop-order entry takes the previous bar's low and a short
+                ' For this stop a long enuHighLow entry takes the previous bar's low and a short
                 ' its high; Plot uses the same mapping and must stay in step.
-                Case INSStops.enuEntryCalcOptions.eStopOrders
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -171,7 +178,7 @@ Public Class CStops_FixedLossPivotPoint
                 For j = lEntryRec To lEndBar
                     If fLO(j) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = j
-                        tExitInfo.nSigExit = enuStops.DPLossLimit
+                        tExitInfo.nSigExit = enuStops.enuStopLossPivot
                         Exit For
                     End If
                 Next j
@@ -179,7 +186,7 @@ Public Class CStops_FixedLossPivotPoint
                 For j = lEntryRec To lEndBar
                     If fHI(j) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = j
-                        tExitInfo.nSigExit = enuStops.DPLossLimit
+                        tExitInfo.nSigExit = enuStops.enuStopLossPivot
                         Exit For
                     End If
                 Next j
@@ -225,7 +232,7 @@ Public Class CStops_FixedLossPivotPoint
 
             ' fEntryValue is used as passed, since no entry calc option is applied in this method.
             oDataFinder = oDP
-            oPPData = oDataFinder.GetDPCalculation(enuDPCalculationType.eFindFixLoss, mnTerm, afParams)
+            oPPData = oDataFinder.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afParams)
 
             lEXTERM_Mult = lEntryRec
             While Not bDone
@@ -271,11 +278,11 @@ Public Class CStops_FixedLossPivotPoint
 
             ' adjust the parameters to no longer have a negative value
             If lEntryRec - CInt(mafParamValue(1)) < 0 Then
-                mnUnit = enuPriceUnit.ePointUnit
+                mnUnit = enuPriceUnit.enuPriceUnitPoints
             End If
 
             ' Here the ATR is read at the entry bar, while GetStop reads the bar before entry.
-            If mnUnit = enuPriceUnit.eATRUnit And lEntryRec - CInt(mafParamValue(1)) >= 0 Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR And lEntryRec - CInt(mafParamValue(1)) >= 0 Then
                 ' the most recent value available at the time of discovery
                 fATR = oDP.ATREx(lEntryRec, mafParamValue(1))
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
@@ -283,9 +290,9 @@ Public Class CStops_FixedLossPivotPoint
                     ' 2 percent.
                     mafParamValue(0) = Math.Round(fNewStopDiff / fATR, 2)
                 End If
-            ElseIf mnUnit = enuPriceUnit.ePercentUnit Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(0) = Math.Round(100 * fNewStopDiff / fEntryValue, 2)
-            ElseIf mnUnit = enuPriceUnit.ePipUnit AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(0) = CSng(Math.Round(fNewStopDiff, 2)) / CSng(oDP.ProfitData.Pip)
             Else
                 mafParamValue(0) = Math.Round(fNewStopDiff, 2)
@@ -310,14 +317,14 @@ Public Class CStops_FixedLossPivotPoint
         bOK = False
 
         oDataFinder = oDP
-        oPPData = oDataFinder.GetDPCalculation(enuDPCalculationType.eFindFixLoss, mnTerm, afParams)
+        oPPData = oDataFinder.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afParams)
         ' The pivot is looked up at the bar before entry, so only pivots known before the trade
         ' count. A negative index means none yet: the function then returns 0 with bOK False.
         nPP = oPPData.IntegerData(CShort(IIf(bLong, enuDataIndexType.eIndexForLongs, enuDataIndexType.eIndexForShorts)), lEntryRec - 1)
 
         If nPP >= 0 Then
             bOK = True
-            If mnUnit = enuPriceUnit.eATRUnit Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(1))
                 ' An ATR at or beyond ±1E+38, or not above zero, is rejected, and the cushion
                 ' falls back to 1% of the entry value.
@@ -326,9 +333,9 @@ Public Class CStops_FixedLossPivotPoint
                 Else
                     fAddVal = fEntryValue * 0.01F
                 End If
-            ElseIf mnUnit = enuPriceUnit.ePercentUnit Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 fAddVal = fEntryValue * mafParamValue(0) / 100
-            ElseIf mnUnit = enuPriceUnit.ePipUnit AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 fAddVal = mafParamValue(0) * CSng(oDP.ProfitData.Pip)
             Else
                 fAddVal = mafParamValue(0)
@@ -377,7 +384,7 @@ Public Class CStops_FixedLossPivotPoint
 
             If oDP.NumRec <= 0 Then
                 Exit Sub
-            ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.eATRUnit Then
+            ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -391,13 +398,13 @@ Public Class CStops_FixedLossPivotPoint
                     End If
                 End If
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.eCloseOrders
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' leave fEntryValue as is
-                    Case INSStops.enuEntryCalcOptions.eNextOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(nEntryBar)
-                    Case INSStops.enuEntryCalcOptions.eNextClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(nEntryBar - 1)
-                    Case INSStops.enuEntryCalcOptions.eStopOrders
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong Then
                             fEntryValue = oDP.Low(nEntryBar - 1)
                         Else

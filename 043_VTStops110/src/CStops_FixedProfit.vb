@@ -10,6 +10,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CStops_FixedProfit
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Fixed Profit Stop", "Fixed Profit", "Takes profit when price moves a fixed distance in favour of the entry.")
+        InitializeParameters(3, New String() {"Target", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {5, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Target"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 #Region " Overridden COM Interface "
 
@@ -25,16 +32,16 @@ Public Class CStops_FixedProfit
                 '-----------------------------------------------------------------------------
 
                 Select Case mnUnit
-                    Case enuPriceUnit.ePointUnit
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Fixed Profit Stop with a target of " & _
                                 mafParamValue(0).ToString() & " points."
-                    Case enuPriceUnit.ePercentUnit
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return "Fixed Profit Stop with a target of " & _
                                 mafParamValue(0).ToString() & " percent."
-                    Case enuPriceUnit.eATRUnit
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return "Fixed Profit Stop with a target of " & _
                                 mafParamValue(0).ToString() & " ATR."
-                    Case enuPriceUnit.ePipUnit
+                    Case enuPriceUnit.enuPriceUnitPip
                         Return "Fixed Profit Stop with a target of " & _
                                 mafParamValue(0).ToString() & " PIPs."
                     ' Unknown units show the number with no unit word.
@@ -96,7 +103,7 @@ Public Class CStops_FixedProfit
             '----------------------------------------------------------------------
             '	DON'T TRY TO WORK WITHOUT ALL PARAMS
             '----------------------------------------------------------------------
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.eATRUnit Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 ' Without a positive parameter 1 no ATR can be read, so no level is set.
                 Exit Sub
             End If
@@ -104,13 +111,13 @@ Public Class CStops_FixedProfit
             ' Next open reads the entry bar, the other options read the bar before. CalculateParam
             ' and Plot repeat this mapping and must stay identical so the levels agree.
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eCloseOrders
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' leave fEntryValue as is
-                Case INSStops.enuEntryCalcOptions.eNextOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eNextClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eStopOrders
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
                     Else
@@ -151,7 +158,7 @@ Public Class CStops_FixedProfit
                 For j = lEntryRec To lEndBar
                     If fHI(j) >= tExitInfo.fCurrentProfitLevel Then
                         tExitInfo.nExitBar = j
-                        tExitInfo.nSigExit = enuStops.DPProfitTarget
+                        tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                         Exit For
                     End If
                 Next j
@@ -159,7 +166,7 @@ Public Class CStops_FixedProfit
                 For j = lEntryRec To lEndBar
                     If fLO(j) <= tExitInfo.fCurrentProfitLevel Then
                         tExitInfo.nExitBar = j
-                        tExitInfo.nSigExit = enuStops.DPProfitTarget
+                        tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                         Exit For
                     End If
                 Next j
@@ -192,18 +199,18 @@ Public Class CStops_FixedProfit
             '----------------------------------------------------------------------
             '	DON'T TRY TO WORK WITHOUT ALL PARAMS
             '----------------------------------------------------------------------
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.eATRUnit Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.eCloseOrders
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' leave fEntryValue as is
-                Case INSStops.enuEntryCalcOptions.eNextOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.eNextClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.eStopOrders
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
                     Else
@@ -220,15 +227,15 @@ Public Class CStops_FixedProfit
                 fStopDiff = fEntryValue - fStopLevel
             End If
 
-            If mnUnit = enuPriceUnit.eATRUnit Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(1))
                 ' A rejected ATR leaves parameter 0 at its previous value.
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
                     mafParamValue(0) = fStopDiff / fATR
                 End If
-            ElseIf mnUnit = enuPriceUnit.ePercentUnit Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(0) = (100 * fStopDiff) / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.ePipUnit AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(0) = fStopDiff / CSng(oDP.ProfitData.Pip)
             Else
                 mafParamValue(0) = fStopDiff
@@ -249,7 +256,7 @@ Public Class CStops_FixedProfit
 
         ' The ATR is read at the bar before entry, the same bar CalculateParam uses, so a derived
         ' parameter rebuilds the same level before rounding.
-        If mnUnit = enuPriceUnit.eATRUnit Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(1))
             ' An ATR at or beyond ±1E+38, or not above zero, is rejected, and the offset falls
             ' back to 1% of the entry value, e.g. entry 50 gives 0.5.
@@ -258,9 +265,9 @@ Public Class CStops_FixedProfit
             Else
                 fAddVal = fEntryValue * 0.01F
             End If
-        ElseIf mnUnit = enuPriceUnit.ePercentUnit Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fAddVal = fEntryValue * mafParamValue(0) / 100
-        ElseIf mnUnit = enuPriceUnit.ePipUnit AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fAddVal = mafParamValue(0) * CSng(oDP.ProfitData.Pip)
         Else
             fAddVal = mafParamValue(0)
@@ -306,7 +313,7 @@ Public Class CStops_FixedProfit
             '----------------------------------------------------------------------
             '	DON'T TRY TO WORK WITHOUT ALL PARAMS
             '----------------------------------------------------------------------
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.eATRUnit Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -328,13 +335,13 @@ Public Class CStops_FixedProfit
                     End If
                 End If
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.eCloseOrders
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' leave fEntryValue as is
-                    Case INSStops.enuEntryCalcOptions.eNextOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(nEntryBar)
-                    Case INSStops.enuEntryCalcOptions.eNextClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(nEntryBar - 1)
-                    Case INSStops.enuEntryCalcOptions.eStopOrders
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong Then
                             fEntryValue = oDP.High(nEntryBar - 1)
                         Else

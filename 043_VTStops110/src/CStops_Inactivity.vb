@@ -11,6 +11,13 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class CStops_Inactivity
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Inactivity Stop", "Inactivity", "Exits a trade that has not gained a minimum amount within a number of bars.")
+        InitializeParameters(3, New String() {"Number of Bars", "Minimum Gain", "ATR Period"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {10, 1, 14})
+        InitializeDisplaySettings(1, New String() {"Minimum Gain"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 #Region " Parameter Definition Functions "
     Public Overrides ReadOnly Property Summary() As String
@@ -19,13 +26,13 @@ Public Class CStops_Inactivity
             Dim sSummary As String
             Try
                 Select Case mnUnit
-                    Case enuPriceUnit.PriceUnitPoint
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sSummary = "Inactivity exit with a minimum gain of " & mafParamValue(1).ToString & " points within " & mafParamValue(0).ToString & " bars."
-                    Case enuPriceUnit.PriceUnitPercentage
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sSummary = "Inactivity exit with a minimum gain of " & mafParamValue(1).ToString & " percent within " & mafParamValue(0).ToString & " bars."
-                    Case enuPriceUnit.PriceUnitATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sSummary = "Inactivity exit with a minimum gain of " & mafParamValue(1).ToString & " ATR within " & mafParamValue(0).ToString & " bars."
-                    Case enuPriceUnit.PriceUnitPIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sSummary = "Inactivity exit with a minimum gain of " & mafParamValue(1).ToString & " PIPs within " & mafParamValue(0).ToString & " bars."
                     Case Else
                         sSummary = "Inactivity exit with a minimum gain of " & mafParamValue(1).ToString & " within " & mafParamValue(0).ToString & " bars."
@@ -53,22 +60,22 @@ Public Class CStops_Inactivity
             If mafParamValue(0) < 0 Then Exit Sub
             ' A gain measured in ATR needs a positive ATR period. Without one, no exit is set and
             ' bActive stays as passed.
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.PriceUnitATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             'Makes stop active 
             tExitInfo.bActive = True
 
             'Set entry price level
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.EntryAtClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.EntryAtOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                ' EntryAtAsk keeps the fEntryValue passed in.
-                Case INSStops.enuEntryCalcOptions.EntryAtAsk
-                ' All five EntryAtRec options use the previous bar's low for a long and its high
-                ' for a short, whichever option is chosen.
-                Case INSStops.enuEntryCalcOptions.EntryAtRecClose, INSStops.enuEntryCalcOptions.EntryAtRecHigh, INSStops.enuEntryCalcOptions.EntryAtRecHL2, INSStops.enuEntryCalcOptions.EntryAtRecLow, INSStops.enuEntryCalcOptions.EntryAtRecOpen
+                ' enuEntry keeps the fEntryValue passed in.
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                ' enuHighLow uses the previous bar's low for a long and its high
+                ' for a short.
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -105,7 +112,7 @@ Public Class CStops_Inactivity
                         ' deadline, so a touch on bar 205 still cancels the exit. With 0 bars the
                         ' trade exits on the entry bar unless that bar reaches the level.
                         tExitInfo.nExitBar = lEntryRec + mafParamValue(0)
-                        tExitInfo.nSigExit = INSStops.enuStops.stExit
+                        tExitInfo.nSigExit = enuStops.enuStopInactivity
                         Exit Sub
                     End If
                 Next
@@ -120,7 +127,7 @@ Public Class CStops_Inactivity
                     'Price close exit?
                     If j >= (lEntryRec + mafParamValue(0)) Then
                         tExitInfo.nExitBar = lEntryRec + mafParamValue(0)
-                        tExitInfo.nSigExit = INSStops.enuStops.stExit
+                        tExitInfo.nSigExit = enuStops.enuStopInactivity
                         Exit Sub
                     End If
                 Next
@@ -139,16 +146,16 @@ Public Class CStops_Inactivity
         Dim fStopOffset As Single
         Dim fATR As Single
 
-        If mnUnit = enuPriceUnit.PriceUnitATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
             If fATR > BAD_LOW_VALUE And fATR < BAD_HIGH_VALUE And fATR > 0 Then
                 fStopOffset = mafParamValue(1) * fATR
             Else
                 fStopOffset = fEntryValue * 0.01
             End If
-        ElseIf mnUnit = enuPriceUnit.PriceUnitPercentage Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fStopOffset = fEntryValue * mafParamValue(1) / 100
-        ElseIf (mnUnit = enuPriceUnit.PriceUnitPIP) AndAlso (oDP.SymbolType = enuSymbolType.Forex) Then
+        ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
             fStopOffset = mafParamValue(1) * oDP.ProfitData.Pip
         Else
             fStopOffset = mafParamValue(1)
@@ -176,7 +183,7 @@ Public Class CStops_Inactivity
             End If
 
             'Data checks
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.PriceUnitATR Then
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -197,12 +204,12 @@ Public Class CStops_Inactivity
 
                 'Set entry price level
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.EntryAtClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(lEntryRec - 1)
-                    Case INSStops.enuEntryCalcOptions.EntryAtOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(lEntryRec)
-                    Case INSStops.enuEntryCalcOptions.EntryAtAsk
-                    Case INSStops.enuEntryCalcOptions.EntryAtRecClose, INSStops.enuEntryCalcOptions.EntryAtRecHigh, INSStops.enuEntryCalcOptions.EntryAtRecHL2, INSStops.enuEntryCalcOptions.EntryAtRecLow, INSStops.enuEntryCalcOptions.EntryAtRecOpen
+                    Case INSStops.enuEntryCalcOptions.enuEntry
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong Then
                             fEntryValue = oDP.Low(lEntryRec - 1)
                         Else
@@ -239,7 +246,7 @@ Public Class CStops_Inactivity
                 ' Period parameters must be whole, non-negative and within Integer range. For
                 ' example, 14.5 fails because it converts to an integer that differs from it by
                 ' 0.5.
-                If manParamType(i) = enuParamType.Period Then
+                If manParamType(i) = enuParamType.enuParamTypePeriod Then
                     If mafParamValue(i) < 0 Or mafParamValue(i) > Integer.MaxValue Or Math.Abs(mafParamValue(i) - CType(mafParamValue(i), Integer)) > 0 Then
                         bValid = False
                     End If

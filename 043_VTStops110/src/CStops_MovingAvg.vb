@@ -11,6 +11,13 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class CStops_MovingAvg
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Moving Average CrossOver Stop", "Moving Avg", "Trails a cushion beyond a moving average once price has reached it.")
+        InitializeParameters(4, New String() {"Period", "Maximum Bars", "Cushion", "ATR Period"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {20, 0, 1, 14})
+        InitializeDisplaySettings(3, New String() {"Moving Average", "Inactive", "Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 #Region " Parameter Definition Functions "
     Public Overrides ReadOnly Property Summary() As String
@@ -19,13 +26,13 @@ Public Class CStops_MovingAvg
             Dim sSummary As String
             Try
                 Select Case mnUnit
-                    Case enuPriceUnit.PriceUnitPoint
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sSummary = "Moving Average CrossOver Stop using a " & mafParamValue(0).ToString & " period moving average, and a cushion of " & mafParamValue(2).ToString & " points."
-                    Case enuPriceUnit.PriceUnitPercentage
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sSummary = "Moving Average CrossOver Stop using a " & mafParamValue(0).ToString & " period moving average, and a cushion of " & mafParamValue(2).ToString & " percent."
-                    Case enuPriceUnit.PriceUnitATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sSummary = "Moving Average CrossOver Stop using a " & mafParamValue(0).ToString & " period moving average, and a cushion of " & mafParamValue(2).ToString & " ATR."
-                    Case enuPriceUnit.PriceUnitPIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sSummary = "Moving Average CrossOver Stop using a " & mafParamValue(0).ToString & " period moving average, and a cushion of " & mafParamValue(2).ToString & " PIP."
                     Case Else
                         sSummary = "Moving Average CrossOver Stop using a " & mafParamValue(0).ToString & " period moving average, and a cushion of " & mafParamValue(2).ToString & "."
@@ -53,7 +60,7 @@ Public Class CStops_MovingAvg
 
             'Data checks
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.PriceUnitATR Then Exit Sub
+            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             'Makes stop active 
             tExitInfo.bActive = mbActive
@@ -77,12 +84,12 @@ Public Class CStops_MovingAvg
 
             'Set entry price level
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.EntryAtClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.EntryAtOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.EntryAtAsk
-                Case INSStops.enuEntryCalcOptions.EntryAtRecClose, INSStops.enuEntryCalcOptions.EntryAtRecHigh, INSStops.enuEntryCalcOptions.EntryAtRecHL2, INSStops.enuEntryCalcOptions.EntryAtRecLow, INSStops.enuEntryCalcOptions.EntryAtRecOpen
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -136,7 +143,7 @@ Public Class CStops_MovingAvg
                         ' the stop.
                         If afCheckLow(i) <= tExitInfo.fCurrentLossLevel Then
                             tExitInfo.nExitBar = i
-                            tExitInfo.nSigExit = INSStops.enuStops.stOutOfMarket
+                            tExitInfo.nSigExit = enuStops.enuStopMovAvgXOver
                             Exit Sub
                         End If
                     ElseIf tExitInfo.bActive = False Then
@@ -157,7 +164,7 @@ Public Class CStops_MovingAvg
                     If tExitInfo.bActive Then
                         If afCheckHigh(i) >= tExitInfo.fCurrentLossLevel Then
                             tExitInfo.nExitBar = i
-                            tExitInfo.nSigExit = INSStops.enuStops.stOutOfMarket
+                            tExitInfo.nSigExit = enuStops.enuStopMovAvgXOver
                             Exit Sub
                         End If
                     ElseIf tExitInfo.bActive = False Then
@@ -184,8 +191,8 @@ Public Class CStops_MovingAvg
 
             Dim aParams(1) As Single
             aParams(0) = mafParamValue(0)
-            aParams(1) = enuStdCalculations.MovingAvg
-            oCalc = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.Standard, enuTerm.Short, aParams)
+            aParams(1) = enuPrice.enuClose
+            oCalc = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, enuTerm.enuTermShort, aParams)
             afMovAvg = oCalc.ArraySingleData(0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -205,16 +212,16 @@ Public Class CStops_MovingAvg
 
             'Data checks
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.PriceUnitATR Then Exit Sub
+            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             'Set entry price level
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.EntryAtClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.EntryAtOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.EntryAtAsk
-                Case INSStops.enuEntryCalcOptions.EntryAtRecClose, INSStops.enuEntryCalcOptions.EntryAtRecHigh, INSStops.enuEntryCalcOptions.EntryAtRecHL2, INSStops.enuEntryCalcOptions.EntryAtRecLow, INSStops.enuEntryCalcOptions.EntryAtRecOpen
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -236,7 +243,7 @@ Public Class CStops_MovingAvg
             fCushion = GetCushion(lEntryRec, lEndRec, fMovAvg, fStopLevel, oDP, bLong)
 
             Dim fATR As Single
-            If mnUnit = enuPriceUnit.PriceUnitATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(3))
                 If fATR > BAD_LOW_VALUE And fATR < BAD_HIGH_VALUE And fATR > 0 Then
                     ' Example: a distance of 3 with an ATR of 1.5 stores a cushion of 2. With no
@@ -245,11 +252,11 @@ Public Class CStops_MovingAvg
                 Else
                     Exit Sub
                 End If
-            ElseIf mnUnit = enuPriceUnit.PriceUnitPercentage Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 ' Example: a distance of 2 at an entry of 100 stores 2 percent.
                 mafParamValue(2) = 100 * fCushion / fEntryValue
 
-            ElseIf (mnUnit = enuPriceUnit.PriceUnitPIP) AndAlso (oDP.SymbolType = enuSymbolType.Forex) Then
+            ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
                 mafParamValue(2) = fCushion / oDP.ProfitData.Pip
             Else
                 mafParamValue(2) = fCushion
@@ -304,16 +311,16 @@ Public Class CStops_MovingAvg
         Dim fStopOffset As Single
         Dim fATR As Single
 
-        If mnUnit = enuPriceUnit.PriceUnitATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(3))
             If fATR > BAD_LOW_VALUE And fATR < BAD_HIGH_VALUE And fATR > 0 Then
                 fStopOffset = mafParamValue(2) * fATR
             Else
                 fStopOffset = fEntryValue * 0.01
             End If
-        ElseIf mnUnit = enuPriceUnit.PriceUnitPercentage Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fStopOffset = fEntryValue * mafParamValue(2) / 100
-        ElseIf (mnUnit = enuPriceUnit.PriceUnitPIP) AndAlso (oDP.SymbolType = enuSymbolType.Forex) Then
+        ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
             fStopOffset = mafParamValue(2) * oDP.ProfitData.Pip
         Else
             fStopOffset = mafParamValue(2)
@@ -342,7 +349,7 @@ Public Class CStops_MovingAvg
             If oDP.NumRec <= 0 Then
                 Exit Sub
             End If
-            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.PriceUnitATR Then
+            If mafParamValue(3) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -394,12 +401,12 @@ Public Class CStops_MovingAvg
 
                     'Set entry price level
                     Select Case mnEntryCalcOption
-                        Case INSStops.enuEntryCalcOptions.EntryAtClose
+                        Case INSStops.enuEntryCalcOptions.enuClose
                             fEntryValue = oDP.Close(lEntryRec - 1)
-                        Case INSStops.enuEntryCalcOptions.EntryAtOpen
+                        Case INSStops.enuEntryCalcOptions.enuOpen
                             fEntryValue = oDP.Open(lEntryRec)
-                        Case INSStops.enuEntryCalcOptions.EntryAtAsk
-                        Case INSStops.enuEntryCalcOptions.EntryAtRecClose, INSStops.enuEntryCalcOptions.EntryAtRecHigh, INSStops.enuEntryCalcOptions.EntryAtRecHL2, INSStops.enuEntryCalcOptions.EntryAtRecLow, INSStops.enuEntryCalcOptions.EntryAtRecOpen
+                        Case INSStops.enuEntryCalcOptions.enuEntry
+                        Case INSStops.enuEntryCalcOptions.enuHighLow
                             If bLong Then
                                 fEntryValue = oDP.Low(lEntryRec - 1)
                             Else

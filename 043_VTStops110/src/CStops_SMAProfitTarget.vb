@@ -4,6 +4,12 @@ Option Explicit On
 Imports ZenveLor
 
 Public Class CStops_SMAProfitTarget : Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "SMA Profit Target", "SMA Target", "Takes profit when the close crosses the simple moving average of closes.")
+        InitializeParameters(1, New String() {"Period"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {20})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
     ''' <summary>
     ''' Exits a long on the first close above the simple moving average of close, and a short on the
     ''' first close below it. Parameter 0 is the period.
@@ -46,7 +52,7 @@ Public Class CStops_SMAProfitTarget : Inherits CStopBase
                     ' The test is strict, so a close exactly on the average does not exit.
                     If afPriceData(lRec) > afSMAData(lRec) Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.iIndicatorLimit
+                        tExitInfo.nSigExit = enuStops.enuStopMovAvgXOver
                         Exit For
                     End If
                 Next lRec
@@ -55,7 +61,7 @@ Public Class CStops_SMAProfitTarget : Inherits CStopBase
                 For lRec = lEntryRec To tExitInfo.nExitBar
                     If afPriceData(lRec) < afSMAData(lRec) Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.iIndicatorLimit
+                        tExitInfo.nSigExit = enuStops.enuStopMovAvgXOver
                         Exit For
                     End If
                 Next lRec
@@ -75,9 +81,9 @@ Public Class CStops_SMAProfitTarget : Inherits CStopBase
     ''' </summary>
     Private Shared Sub GetMovingAvg(ByVal oDP As CNSDPBase, ByVal nParam As Integer, ByRef afMovAvg() As Single)
 
-        Dim vDPCalculated As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.SimpleMovingAvg, _
-                                                                                        enuTerm.iLong, _
-                                                                                        New Single() {nParam, enuPriceType.iClose})
+        Dim vDPCalculated As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, _
+                                                                                        enuTerm.enuTermLong, _
+                                                                                        New Single() {nParam, enuPrice.enuClose})
         afMovAvg = vDPCalculated.ArraySingleData(0)
     End Sub
 

@@ -4,6 +4,13 @@ Option Explicit On
 Imports ZenveLor
 
 Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Simple Trailing Profit Stop", "Trailing Profit", "Trails the stop a fixed distance behind the lows (long) or highs (short) since entry.")
+        InitializeParameters(3, New String() {"Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {3, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
     Public Overrides ReadOnly Property Summary() As String
         Get
             Dim sSource As String = String.Empty
@@ -14,16 +21,16 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
                 ' Parameter 0 is the stop amount. The suffix follows mnUnit, and an unknown unit
                 ' gets no suffix.
                 Select Case mnUnit
-                    Case Is = enuPriceUnit.Point
+                    Case Is = enuPriceUnit.enuPriceUnitPoints
                         sReturnString = msName & " with a stop of " & CSng(mafParamValue(0)).ToString & " points."
 
-                    Case Is = enuPriceUnit.Percent
+                    Case Is = enuPriceUnit.enuPriceUnitPercent
                         sReturnString = msName & " with a stop of " & CSng(mafParamValue(0)).ToString & " percent."
 
-                    Case Is = enuPriceUnit.ATR 'Volatility
+                    Case Is = enuPriceUnit.enuPriceUnitATR 'Volatility
                         sReturnString = msName & " with a stop of " & CSng(mafParamValue(0)).ToString & " ATR."
 
-                    Case Is = enuPriceUnit.Pips
+                    Case Is = enuPriceUnit.enuPriceUnitPip
                         sReturnString = msName & " with a stop of " & CSng(mafParamValue(0)).ToString & " PIPs."
 
                     Case Else
@@ -63,19 +70,19 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
         Dim fStop As Single
         Dim fATR As Single
 
-        If mnUnit = enuPriceUnit.ATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             ' ATR is read on the bar before entry, with parameter 1 as its period.
             fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
-            If (fATR > nodata) And (fATR < maxdata) And (fATR > 0) Then
+            If (fATR > BAD_LOW_VALUE) And (fATR < BAD_HIGH_VALUE) And (fATR > 0) Then
                 fStop = fValue * fATR
             Else
-                ' If the ATR is at or beyond the nodata/maxdata bounds, or not above zero, the
+                ' If the ATR is at or beyond the BAD_LOW_VALUE/BAD_HIGH_VALUE bounds, or not above zero, the
                 ' distance falls back to 1% of the entry value.
                 fStop = fEntryValue * 0.01!
             End If
-        ElseIf mnUnit = enuPriceUnit.Percent Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fStop = fEntryValue * fValue / 100
-        ElseIf mnUnit = enuPriceUnit.Pips Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
             fStop = fValue * CSng(oDP.ProfitData.Pip)
         Else
             fStop = fValue
@@ -161,7 +168,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
             End If
 
             ' ATR mode needs a positive period. Without one the exit is not activated.
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.ATR) Then
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.enuPriceUnitATR) Then
                 Exit Sub
             End If
 
@@ -203,15 +210,14 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
             End If
 
             Select Case mnEntryCalcOption
-                ' Each case matches either the literal number or the enum value. Midpoint keeps
-                ' the entry value the caller passed in.
-                Case Is = 2, INSStops.enuEntryCalcOptions.Midpoint
+                ' enuEntry keeps the entry value the caller passed in.
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     'Assume fEntry is already set
 
-                Case Is = 3, INSStops.enuEntryCalcOptions.Open
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
 
-                Case Is = 1, INSStops.enuEntryCalcOptions.Close
+                Case INSStops.enuEntryCalcOptions.enuClose
                     ' Close and HighLow take the bar before entry, while Open takes the entry bar
                     ' itself.
                     fEntryValue = oDP.Close(lEntryRec - 1)
@@ -246,7 +252,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
 
                     If afStopLowData(lRec) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.iStopLimit
+                        tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                         Exit For
                     End If
 
@@ -273,7 +279,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
 
                     If afStopHighData(lRec) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.iStopLimit
+                        tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                         Exit For
                     End If
                     '--------------------------------------------------------------------------------------------
@@ -306,18 +312,18 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
             If lEntryRec <= 0 Then
                 Exit Sub
             End If
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.ATR) Then
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.enuPriceUnitATR) Then
                 Exit Sub
             End If
 
             Select Case mnEntryCalcOption
-                Case Is = 2, INSStops.enuEntryCalcOptions.Midpoint
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     'Assume fEntry is already set
 
-                Case Is = 3, INSStops.enuEntryCalcOptions.Open
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
 
-                Case Is = 1, INSStops.enuEntryCalcOptions.Close
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
 
                 Case Else 'enuEntryCalcOptions.HighLow
@@ -337,15 +343,15 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
                 fCushion = GetCushion(lEntryRec, lEndRec, fEntryValue, fStopLevel, bLong)
             End If
 
-            If mnUnit = enuPriceUnit.ATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 ' If the ATR fails these checks, parameter 0 keeps its current value.
-                If (fATR > nodata) And (fATR < maxdata) And (fATR > 0) Then
+                If (fATR > BAD_LOW_VALUE) And (fATR < BAD_HIGH_VALUE) And (fATR > 0) Then
                     mafParamValue(0) = fCushion / fATR
                 End If
-            ElseIf mnUnit = enuPriceUnit.Percent Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(0) = 100 * fCushion / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.Pips Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
                 mafParamValue(0) = fCushion / CSng(oDP.ProfitData.Pip)
             Else
                 mafParamValue(0) = fCushion
@@ -388,7 +394,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
 
             If oDP.NumRec <= 0 Then Exit Sub
 
-            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.ATR) Then Exit Sub
+            If (mafParamValue(1) <= 0) AndAlso (mnUnit = enuPriceUnit.enuPriceUnitATR) Then Exit Sub
 
             If mbUseClosePrice Then
                 afHighData = oDP.ArrClose()
@@ -416,13 +422,13 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
                 End If
 
                 Select Case mnEntryCalcOption
-                    Case Is = 2, INSStops.enuEntryCalcOptions.Midpoint
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         'Assume fEntry is already set
 
-                    Case Is = 3, INSStops.enuEntryCalcOptions.Open
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         lEntryPrice = oDP.Open(lEntryRec)
 
-                    Case Is = 1, INSStops.enuEntryCalcOptions.Close
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         lEntryPrice = oDP.Close(lEntryRec - 1)
 
                     Case Else 'enuEntryCalcOptions.HighLow

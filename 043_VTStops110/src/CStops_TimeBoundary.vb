@@ -10,6 +10,13 @@ Imports ZenveLor
 Public Class CStops_TimeBoundary
 
     Inherits CStopBase
+    Public Sub New()
+        InitializeDescription(CStopsLib.gnLibraryID, "Trade Session Boundary Stop", "Session Boundary", "Exits intraday trades a set number of minutes before the trade session closes.")
+        InitializeParameters(1, New String() {"Minutes Before Close"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {15})
+        InitializeDisplaySettings(1, New String() {"Exit"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
     Public Overrides ReadOnly Property Summary() As String
         Get
@@ -37,8 +44,8 @@ Public Class CStops_TimeBoundary
         Dim sDesc As String = String.Empty
 
         Try
-            ' Any periodicity other than Date_ returns with tExitInfo untouched, bActive included.
-            If (oDP.Periodicity <> enuPeriodicity.Date_) Then
+            ' Any periodicity other than minutes returns with tExitInfo untouched, bActive included.
+            If (oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
                 Exit Sub
             End If
 
@@ -88,7 +95,7 @@ Public Class CStops_TimeBoundary
                         End If
                     End If
                     tExitInfo.nExitBar = lPrevBar
-                    tExitInfo.nSigExit = enuStops.stpTradeSessEndStop
+                    tExitInfo.nSigExit = enuStops.enuStopTimeBoundary
                     Exit Sub
                 End If
             Next
@@ -121,7 +128,7 @@ Public Class CStops_TimeBoundary
             Dim lPlotIndex As Integer
 
 
-            If (oDP.Periodicity <> enuPeriodicity.Date_) Then
+            If (oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
                 Exit Sub
             End If
 

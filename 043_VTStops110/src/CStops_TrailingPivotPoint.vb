@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CStops_TrailingPivotPoint
 
    Inherits CStopBase
+   Public Sub New()
+      InitializeDescription(CStopsLib.gnLibraryID, "Trailing Pivot Point", "Trailing Pivot", "Trails the stop a cushion beyond each newer pivot of the chosen term.")
+      InitializeParameters(3, New String() {"Cushion", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {0, 14, 0})
+      InitializeDisplaySettings(3, New String() {"Stop", "Step", "Zig Zag"})
+      InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, enuTerm.enuTermMedium, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+   End Sub
+
 
    Public Overrides ReadOnly Property Summary() As String
       Get
@@ -21,11 +28,11 @@ Public Class CStops_TrailingPivotPoint
             Dim sTerm As String
 
             Select Case mnTerm
-               Case enuTerm.[Short]
+               Case enuTerm.enuTermShort
                   sTerm = "short Term"
-               Case enuTerm.Medium
+               Case enuTerm.enuTermMedium
                   sTerm = "medium Term"
-               Case enuTerm.[Long]
+               Case enuTerm.enuTermLong
                   sTerm = "long Term"
                Case Else
                   ' An unknown term still produces a readable summary.
@@ -33,13 +40,13 @@ Public Class CStops_TrailingPivotPoint
             End Select
 
             Select Case mnUnit
-               Case enuPriceUnit.Points
+               Case enuPriceUnit.enuPriceUnitPoints
                   sOut = "Trailing Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " points."
-               Case enuPriceUnit.Percent
+               Case enuPriceUnit.enuPriceUnitPercent
                   sOut = "Trailing Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " percent."
-               Case enuPriceUnit.ATR
+               Case enuPriceUnit.enuPriceUnitATR
                   sOut = "Trailing Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " ATR."
-               Case enuPriceUnit.PIPs
+               Case enuPriceUnit.enuPriceUnitPip
                   sOut = "Trailing Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " PIPs."
                Case Else
                   sOut = "Trailing Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & "."
@@ -102,26 +109,26 @@ Public Class CStops_TrailingPivotPoint
          End If
 
          ' ATR cushions need a positive ATR period; without one no stop is set.
-         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.ATR) Then
+         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR) Then
             Exit Sub
          End If
 
-         ' FillPrice and StopPrice keep the value passed in. The other options replace it from the
+         ' enuEntry keeps the value passed in. The other options replace it from the
          ' bars around entry.
          Select Case mnEntryCalcOption
-            Case INSStops.enuEntryCalcOptions.FillPrice
+            Case INSStops.enuEntryCalcOptions.enuEntry
                'so nothing.  use the real fill price.
 
-            Case INSStops.enuEntryCalcOptions.StopPrice
+            Case INSStops.enuEntryCalcOptions.enuEntry
                'use the stop price
-            Case INSStops.enuEntryCalcOptions.NextOpen
+            Case INSStops.enuEntryCalcOptions.enuOpen
                fEntryValue = oDP.Open(lEntryRec)
 
 
-            Case INSStops.enuEntryCalcOptions.YesterdayClose
+            Case INSStops.enuEntryCalcOptions.enuClose
                fEntryValue = oDP.Close(lEntryRec - 1)
 
-            Case INSStops.enuEntryCalcOptions.YesterdayHiLo
+            Case INSStops.enuEntryCalcOptions.enuHighLow
                If (bLong) Then
                   fEntryValue = oDP.Low(lEntryRec - 1)
                Else
@@ -213,7 +220,7 @@ Public Class CStops_TrailingPivotPoint
 
                   If (afBarStopLow(nCurrentExit) <= tExitInfo.fCurrentLossLevel) Then
                      tExitInfo.nExitBar = nCurrentExit
-                     tExitInfo.nSigExit = enuStops.stpTrailingRevStop
+                     tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                      Exit Sub
                   End If
 
@@ -237,7 +244,7 @@ Public Class CStops_TrailingPivotPoint
 
                   If (afBarStopLow(nCurrentExit) <= tExitInfo.fCurrentLossLevel) Then
                      tExitInfo.nExitBar = nCurrentExit
-                     tExitInfo.nSigExit = enuStops.stpTrailingRevStop
+                     tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                      Exit Sub
                   End If
                End If
@@ -275,7 +282,7 @@ Public Class CStops_TrailingPivotPoint
                ' We have a valid ZZ
                If (afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
                   tExitInfo.nExitBar = nCurrentExit
-                  tExitInfo.nSigExit = enuStops.stpTrailingRevStop
+                  tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                   Exit Sub
                End If
 
@@ -296,7 +303,7 @@ Public Class CStops_TrailingPivotPoint
 
                If (afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
                   tExitInfo.nExitBar = nCurrentExit
-                  tExitInfo.nSigExit = enuStops.stpTrailingRevStop
+                  tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                   Exit Sub
                End If
             End If
@@ -319,7 +326,7 @@ Public Class CStops_TrailingPivotPoint
       Dim oCalc As CCalculationsBase
       Dim afEmpty(0) As Single
 
-      oCalc = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PivotPoint, mnTerm, afEmpty)
+      oCalc = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afEmpty)
       anZZ = oCalc.ArrayIntegerData(CShort(IIf(bLong, 1, 0)))
 
    End Sub
@@ -369,7 +376,7 @@ Public Class CStops_TrailingPivotPoint
             Exit Sub
          End If
 
-         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.ATR) Then
+         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR) Then
             Exit Sub
          End If
 
@@ -381,19 +388,19 @@ Public Class CStops_TrailingPivotPoint
          End If
 
          Select Case mnEntryCalcOption
-            Case INSStops.enuEntryCalcOptions.FillPrice
+            Case INSStops.enuEntryCalcOptions.enuEntry
                'so nothing.  use the real fill price.
 
-            Case INSStops.enuEntryCalcOptions.StopPrice
+            Case INSStops.enuEntryCalcOptions.enuEntry
                'use the stop price
-            Case INSStops.enuEntryCalcOptions.NextOpen
+            Case INSStops.enuEntryCalcOptions.enuOpen
                fEntryValue = oDP.Open(lEntryRec)
 
 
-            Case INSStops.enuEntryCalcOptions.YesterdayClose
+            Case INSStops.enuEntryCalcOptions.enuClose
                fEntryValue = oDP.Close(lEntryRec - 1)
 
-            Case INSStops.enuEntryCalcOptions.YesterdayHiLo
+            Case INSStops.enuEntryCalcOptions.enuHighLow
                If (bLong) Then
                   fEntryValue = oDP.Low(lEntryRec - 1)
                Else
@@ -404,14 +411,14 @@ Public Class CStops_TrailingPivotPoint
          fCushion = GetCushion(oDP, anZZ, fStopLevel, lEntryRec, lEndRec, bLong)
 
          ' ATR is taken on the bar before entry, using parameter 1 as the period.
-         If (mnUnit = enuPriceUnit.ATR) Then
+         If (mnUnit = enuPriceUnit.enuPriceUnitATR) Then
 
             fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
          Else
-            If (mnUnit = enuPriceUnit.Percent) Then
+            If (mnUnit = enuPriceUnit.enuPriceUnitPercent) Then
                ' Example: a cushion of 2.5 on an entry value of 50 stores 5 percent.
                mafParamValue(0) = 100 * fCushion / fEntryValue
-            ElseIf (mnUnit = enuPriceUnit.PIPs AndAlso oDP.SymbolType = enuSymbolType.Currency) Then
+            ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
 
                ' Example: a cushion of 0.0050 with a pip of 0.0001 stores 50. Non-currency symbols
                ' store the raw cushion instead.
@@ -495,7 +502,7 @@ Public Class CStops_TrailingPivotPoint
       Dim fATR As Single
 
 
-      If (mnUnit = enuPriceUnit.ATR) Then
+      If (mnUnit = enuPriceUnit.enuPriceUnitATR) Then
 
          fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
          ' An unusable or non-positive ATR falls back to 1% of the entry value, so an entry of 80
@@ -509,11 +516,11 @@ Public Class CStops_TrailingPivotPoint
             Return fEntryValue * 0.01F
          End If
 
-      ElseIf (mnUnit = enuPriceUnit.Percent) Then
+      ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPercent) Then
 
          Return fEntryValue * mafParamValue(0) / 100
 
-      ElseIf (mnUnit = enuPriceUnit.PIPs AndAlso oDP.SymbolType = enuSymbolType.Currency) Then
+      ElseIf (mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
 
          ' Pips apply only to currency symbols; other symbols fall through and use the cushion as
          ' points.
@@ -555,7 +562,7 @@ Public Class CStops_TrailingPivotPoint
             Exit Sub
          End If
 
-         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.ATR) Then
+         If (mafParamValue(1) <= 0& AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR) Then
             Exit Sub
          End If
 
@@ -564,7 +571,7 @@ Public Class CStops_TrailingPivotPoint
             Dim oCalc As CCalculationsBase
 
             ' The single-zero array is passed as the calculation's price input, as in GetPivot.
-            oCalc = .GetDPCalculation(enuDPCalculationType.PivotPoint, mnTerm, afPrice)
+            oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afPrice)
             nReversal = oCalc.ArrayIntegerData(1)
             nPivot = oCalc.ArrayIntegerData(0)
 
@@ -600,19 +607,19 @@ Public Class CStops_TrailingPivotPoint
             End If
 
             Select Case mnEntryCalcOption
-               Case INSStops.enuEntryCalcOptions.FillPrice
+               Case INSStops.enuEntryCalcOptions.enuEntry
                   'so nothing.  use the real fill price.
 
-               Case INSStops.enuEntryCalcOptions.StopPrice
+               Case INSStops.enuEntryCalcOptions.enuEntry
                   'use the stop price
-               Case INSStops.enuEntryCalcOptions.NextOpen
+               Case INSStops.enuEntryCalcOptions.enuOpen
                   fEntryValue = oDP.Open(lEntryBar)
 
 
-               Case INSStops.enuEntryCalcOptions.YesterdayClose
+               Case INSStops.enuEntryCalcOptions.enuClose
                   fEntryValue = oDP.Close(lEntryBar - 1)
 
-               Case INSStops.enuEntryCalcOptions.YesterdayHiLo
+               Case INSStops.enuEntryCalcOptions.enuHighLow
                   If (bLong) Then
                      fEntryValue = oDP.Low(lEntryBar - 1)
                   Else

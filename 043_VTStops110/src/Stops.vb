@@ -5,6 +5,12 @@ Imports ZenveLor
 'STOPS 
 Public Class CStops_NBar
   Inherits CStopBase
+  Public Sub New()
+    InitializeDescription(CStopsLib.gnLibraryID, "N-Bar", "N-Bar", "Exits the trade a set number of bars after entry.")
+    InitializeParameters(1, New String() {"Number of Bars"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {5})
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+  End Sub
+
 
   Public Overrides ReadOnly Property Summary() As String 'DESCRIPTION OF STOP; SHOWN IN EXPORTED STRATEGY TEXT
     Get
@@ -41,7 +47,7 @@ Public Class CStops_NBar
       For i As Integer = lEntryRec To tExitInfo.nExitBar
         If i >= lEntryRec + mafParamValue(0) Then
           tExitInfo.nExitBar = lEntryRec + CInt(mafParamValue(0))
-          tExitInfo.nSigExit = enuStops.N_BAR_STOP
+          tExitInfo.nSigExit = enuStops.enuStopNBar
           Exit Sub
         End If
       Next i
@@ -91,6 +97,13 @@ End Class
 ''' </summary>
 Public Class CStops_NextPivotPoint
   Inherits CStopBase
+  Public Sub New()
+    InitializeDescription(CStopsLib.gnLibraryID, "Next Pivot Point", "Next Pivot", "Exits at the first pivot of the chosen term that forms after entry.")
+    InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    InitializeDisplaySettings(1, New String() {"Zig Zag"})
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, enuTerm.enuTermMedium, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+  End Sub
+
 
   Public Overrides ReadOnly Property Summary() As String 'DESCRIPTION OF STOP; SHOWN IN EXPORTED STRATEGY TEXT
     Get
@@ -102,18 +115,18 @@ Public Class CStops_NextPivotPoint
 
         Dim sTerm As String
         Select Case mnTerm
-          Case enuTerm.SHORT_TERM : sTerm = "short Term"
-          Case enuTerm.MEDIUM_TERM : sTerm = "medium Term"
-          Case enuTerm.LONG_TERM : sTerm = "long Term"
+          Case enuTerm.enuTermShort : sTerm = "short Term"
+          Case enuTerm.enuTermMedium : sTerm = "medium Term"
+          Case enuTerm.enuTermLong : sTerm = "long Term"
           Case Else : sTerm = "? Term"
         End Select
 
         Dim s As String
         Select Case mnUnit
           ' Every unit gives the same text; only the term changes it.
-          Case enuPriceUnit.TICKS : s = "Next Pivot Point exit (" & sTerm & ")."
-          Case enuPriceUnit.PERCENT : s = "Next Pivot Point exit (" & sTerm & ")."
-          Case enuPriceUnit.ATR : s = "Next Pivot Point exit (" & sTerm & ")."
+          Case enuPriceUnit.enuPriceUnitPoints : s = "Next Pivot Point exit (" & sTerm & ")."
+          Case enuPriceUnit.enuPriceUnitPercent : s = "Next Pivot Point exit (" & sTerm & ")."
+          Case enuPriceUnit.enuPriceUnitATR : s = "Next Pivot Point exit (" & sTerm & ")."
           Case Else : s = "Next Pivot Point exit (" & sTerm & ")."
         End Select
 
@@ -137,7 +150,7 @@ Public Class CStops_NextPivotPoint
 
       afParam(0) = 1
       Dim oZZ As COTDPBase = oDP
-      Dim oCalc As CCalculationsBase = oZZ.GetDPCalculation(enuDPCalculationType.ZIG_ZAG, mnTerm, afParam)
+      Dim oCalc As CCalculationsBase = oZZ.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afParam)
 
       anHighIdx = oCalc.ArrayIntegerData(0)
       anLowIdx = oCalc.ArrayIntegerData(1)
@@ -161,12 +174,12 @@ Public Class CStops_NextPivotPoint
         If lHighBarNumber > lEntryRec Or lLowBarNumber > lEntryRec Then
           If lHighBarNumber > lEntryRec And lHighBarNumber < tExitInfo.nExitBar Then
             tExitInfo.nExitBar = lHighBarNumber
-            tExitInfo.nSigExit = enuStops.PIVOT_SIGNAL
+            tExitInfo.nSigExit = enuStops.enuStopNextPivot
           End If
 
           If lLowBarNumber > lEntryRec And lLowBarNumber < tExitInfo.nExitBar Then
             tExitInfo.nExitBar = lLowBarNumber
-            tExitInfo.nSigExit = enuStops.PIVOT_SIGNAL
+            tExitInfo.nSigExit = enuStops.enuStopNextPivot
           End If
 
           Exit Sub
@@ -195,6 +208,13 @@ End Class
 
 Public Class CStops_ProfitPivotPoint
   Inherits CStopBase
+  Public Sub New()
+    InitializeDescription(CStopsLib.gnLibraryID, "Profit Pivot Point", "Profit Pivot", "Takes profit at the last pivot before entry plus the average swing, less a cushion.")
+    InitializeParameters(3, New String() {"Cushion", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {0, 14, 0})
+    InitializeDisplaySettings(2, New String() {"Target", "Swing"})
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, enuTerm.enuTermMedium, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+  End Sub
+
 
   Public Overrides ReadOnly Property Summary() As String 'DESCRIPTION OF STOP; SHOWN IN EXPORTED STRATEGY TEXT
     Get
@@ -205,21 +225,21 @@ Public Class CStops_ProfitPivotPoint
       Try
         Dim sTerm As String
         Select Case mnTerm
-          Case enuTerm.SHORT_TERM : sTerm = "short Term"
-          Case enuTerm.MEDIUM_TERM : sTerm = "medium Term"
-          Case enuTerm.LONG_TERM : sTerm = "long Term"
+          Case enuTerm.enuTermShort : sTerm = "short Term"
+          Case enuTerm.enuTermMedium : sTerm = "medium Term"
+          Case enuTerm.enuTermLong : sTerm = "long Term"
           Case Else : sTerm = "? term"
         End Select
 
         Dim s As String
         Select Case mnUnit
-          Case enuPriceUnit.TICKS
+          Case enuPriceUnit.enuPriceUnitPoints
             s = "Profit Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " points."
-          Case enuPriceUnit.PERCENT
+          Case enuPriceUnit.enuPriceUnitPercent
             s = "Profit Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " percent."
-          Case enuPriceUnit.ATR
+          Case enuPriceUnit.enuPriceUnitATR
             s = "Profit Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " ATR."
-          Case enuPriceUnit.PIPs
+          Case enuPriceUnit.enuPriceUnitPip
             s = "Profit Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & " PIPs."
           Case Else
             s = "Profit Pivot Point (" & sTerm & ") with a cushion of " & mafParamValue(0).ToString & "."
@@ -241,19 +261,19 @@ Public Class CStops_ProfitPivotPoint
       If lEntryRec <= 0 Then Exit Sub
       If ParameterValue(1) <= 0 Then Exit Sub
       ' An ATR cushion needs a positive ATR period in parameter 1.
-      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       'CONVERT ENTRY RELATIVE TO SELECTION - fEntryValue
       Select Case mnEntryCalcOption
         ' This option keeps the passed entry value; the others replace it with a price from the
         ' entry bar or the bar before it.
-        Case INSStops.enuEntryCalcOptions.AT_SIGNAL_TO_STOP_FILLED      'AT_SIGNAL_TO_STOP_FILLED
-        Case INSStops.enuEntryCalcOptions.FILL_AT_OPEN_NEXT_BAR         'FILL_AT_OPEN_NEXT_BAR
+        Case INSStops.enuEntryCalcOptions.enuEntry      'AT_SIGNAL_TO_STOP_FILLED
+        Case INSStops.enuEntryCalcOptions.enuOpen         'FILL_AT_OPEN_NEXT_BAR
           fEntryValue = oDP.Open(lEntryRec)
-        Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_NEXT_BAR        'FILL_AT_CLOSE_NEXT_BAR
+        Case INSStops.enuEntryCalcOptions.enuClose        'FILL_AT_CLOSE_NEXT_BAR
           fEntryValue = oDP.Close(lEntryRec - 1)
         ' This option takes the prior bar's high for longs and its low for shorts.
-        Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_OF_SIGNAL_BAR   'FILL_AT_CLOSE_OF_SIGNAL_BAR
+        Case INSStops.enuEntryCalcOptions.enuHighLow   'FILL_AT_CLOSE_OF_SIGNAL_BAR
           If bLong Then
             fEntryValue = oDP.High(lEntryRec - 1)
           Else
@@ -306,7 +326,7 @@ Public Class CStops_ProfitPivotPoint
         For lBarsElapsed = lEntryRec To lCushionBarNum
           If fHigh(lBarsElapsed) >= tExitInfo.fCurrentProfitLevel Then
             tExitInfo.nExitBar = lBarsElapsed
-            tExitInfo.nSigExit = enuStops.PROFIT_PIVOT_POINT_STOP
+            tExitInfo.nSigExit = enuStops.enuStopProfitPivot
             Exit For
           End If
         Next
@@ -314,7 +334,7 @@ Public Class CStops_ProfitPivotPoint
         For lBarsElapsed = lEntryRec To lCushionBarNum
           If fLow(lBarsElapsed) <= tExitInfo.fCurrentProfitLevel Then
             tExitInfo.nExitBar = lBarsElapsed
-            tExitInfo.nSigExit = enuStops.PROFIT_PIVOT_POINT_STOP
+            tExitInfo.nSigExit = enuStops.enuStopProfitPivot
             Exit For
           End If
         Next
@@ -336,7 +356,7 @@ Public Class CStops_ProfitPivotPoint
     Try
 
       If lEntryRec <= 0 Then Exit Sub
-      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       Dim lPP As Integer
       Dim fPPAvgMove As Single
@@ -345,12 +365,12 @@ Public Class CStops_ProfitPivotPoint
       Dim fDiff As Single
 
       Select Case mnEntryCalcOption
-        Case INSStops.enuEntryCalcOptions.AT_SIGNAL_TO_STOP_FILLED      'AT_SIGNAL_TO_STOP_FILLED
-        Case INSStops.enuEntryCalcOptions.FILL_AT_OPEN_NEXT_BAR          'FILL_AT_OPEN_NEXT_BAR
+        Case INSStops.enuEntryCalcOptions.enuEntry      'AT_SIGNAL_TO_STOP_FILLED
+        Case INSStops.enuEntryCalcOptions.enuOpen          'FILL_AT_OPEN_NEXT_BAR
           fEntryValue = oDP.Open(lEntryRec)
-        Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_NEXT_BAR      'FILL_AT_CLOSE_NEXT_BAR
+        Case INSStops.enuEntryCalcOptions.enuClose      'FILL_AT_CLOSE_NEXT_BAR
           fEntryValue = oDP.Close(lEntryRec - 1)
-        Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_OF_SIGNAL_BAR      'FILL_AT_CLOSE_OF_SIGNAL_BAR
+        Case INSStops.enuEntryCalcOptions.enuHighLow      'FILL_AT_CLOSE_OF_SIGNAL_BAR
           If bLong Then
             fEntryValue = oDP.High(lEntryRec - 1)
           Else
@@ -360,7 +380,7 @@ Public Class CStops_ProfitPivotPoint
 
       ' Forces the unit to ticks, so the derived cushion is a plain price distance. The change
       ' stays in mnUnit for all later calls and summaries. The ATR check above runs before this.
-      mnUnit = enuPriceUnit.TICKS
+      mnUnit = enuPriceUnit.enuPriceUnitPoints
 
       Dim fTemp As Single = GetStop(oDP, oIndicators, bLong, lEntryRec, fEntryValue, lPP, fPP, fPPAvgMove, bOK)     'CHECK TO SEE IF PP HAS BEEN IDENTIFIED YET
 
@@ -405,7 +425,7 @@ Public Class CStops_ProfitPivotPoint
     bOK = False
 
     oZZ = oDP
-    Dim oCalc As CCalculationsBase = oZZ.GetDPCalculation(enuDPCalculationType.ZIG_ZAG, mnTerm, afParam)
+    Dim oCalc As CCalculationsBase = oZZ.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afParam)
 
     ' The pivot is looked up on the bar before entry, so lEntryRec must be at least 1.
     nPP = oCalc.IntegerData(CShort(IIf(bLong, 0, 1)), lEntryRec - 1)
@@ -415,7 +435,7 @@ Public Class CStops_ProfitPivotPoint
     bOK = True
 
     'IF CUSHIONING FROM PP GET CUSHION AMOUNT
-    If mnUnit = enuPriceUnit.ATR Then
+    If mnUnit = enuPriceUnit.enuPriceUnitATR Then
       ' Parameter 1 is the ATR period and parameter 0 the ATR multiple, both read on the bar
       ' before entry.
       fATRTick = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
@@ -427,13 +447,13 @@ Public Class CStops_ProfitPivotPoint
         fPPCushion = fEntryValue * 0.01F
       End If
     Else
-      If mnUnit = enuPriceUnit.PERCENT Then
+      If mnUnit = enuPriceUnit.enuPriceUnitPercent Then
         ' Parameter 0 is a percent of entry, e.g. entry 200 with 1.5 gives a cushion of 3.
         fPPCushion = fEntryValue * mafParamValue(0) / 100
       Else
         ' Pips are scaled by the pip size only for forex symbols; for any other unit or symbol,
         ' parameter 0 is taken as a raw price distance.
-        If mnUnit = enuPriceUnit.PIPs AndAlso oDP.SymbolType = enuSymbolType.ForexBase Then
+        If mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForexBase Then
           fPPCushion = mafParamValue(0) * CSng(oDP.ProfitData.Pip)
         Else
           fPPCushion = mafParamValue(0)
@@ -501,7 +521,7 @@ Public Class CStops_ProfitPivotPoint
 
     Try
       If oDP.NumRec <= 0 Then Exit Sub
-      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       Dim fMultiLineY()() As Single
       Dim fMultiLineX()() As Single
@@ -534,12 +554,12 @@ Public Class CStops_ProfitPivotPoint
 
         'CONVERT ENTRY RELATIVE TO SELECTION - fEntry
         Select Case mnEntryCalcOption
-          Case INSStops.enuEntryCalcOptions.AT_SIGNAL_TO_STOP_FILLED      'AT_SIGNAL_TO_STOP_FILLED
-          Case INSStops.enuEntryCalcOptions.FILL_AT_OPEN_NEXT_BAR      'FILL_AT_OPEN_NEXT_BAR
+          Case INSStops.enuEntryCalcOptions.enuEntry      'AT_SIGNAL_TO_STOP_FILLED
+          Case INSStops.enuEntryCalcOptions.enuOpen      'FILL_AT_OPEN_NEXT_BAR
             fEntry = oDP.Open(nEntryBar)
-          Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_NEXT_BAR      'FILL_AT_CLOSE_NEXT_BAR
+          Case INSStops.enuEntryCalcOptions.enuClose      'FILL_AT_CLOSE_NEXT_BAR
             fEntry = oDP.Close(nEntryBar - 1)
-          Case INSStops.enuEntryCalcOptions.FILL_AT_CLOSE_OF_SIGNAL_BAR      'FILL_AT_CLOSE_OF_SIGNAL_BAR
+          Case INSStops.enuEntryCalcOptions.enuHighLow      'FILL_AT_CLOSE_OF_SIGNAL_BAR
             If bLong Then
               fEntry = oDP.High(nEntryBar - 1)
             Else
@@ -592,6 +612,12 @@ End Class
 
 Public Class CStops_ReversingSignals
   Inherits CStopBase
+  Public Sub New()
+    InitializeDescription(CStopsLib.gnLibraryID, "Reversing Signals", "Reversing", "Exits when the system signals the opposite direction.")
+    InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+  End Sub
+
 
   Public Overrides ReadOnly Property Summary() As String 'DESCRIPTION OF STOP; SHOWN IN EXPORTED STRATEGY TEXT
     Get
