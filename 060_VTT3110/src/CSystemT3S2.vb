@@ -7,6 +7,13 @@ Public Class CSystemT3S2
     'amount of periods required to obtain a Standard RSI value
     Private mnPeriods As Integer
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("T3S2", "T3S2", "Long when the standard RSI falls four bars in a row from under 60 and crosses below 10.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, "RSI Periods", ZenveLor.enuParamType.enuParamTypePeriod, 14)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim lRet As Integer
         Dim sErrorDescription As String
@@ -20,7 +27,7 @@ Public Class CSystemT3S2
 
             ' The signal test reads RSI up to three bars before the current bar, so three bars are
             ' added to the RSI period. For example, 14 periods give a warm-up of 17.
-            lRet = mnPeriods + 3
+            lRet = CInt(afMaxParm(0)) + 3
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorDescription)
 
@@ -84,6 +91,7 @@ Public Class CSystemT3S2
         Dim i As Integer
 
         nNumRec = lEndRec - lStartRec + 1
+        mnPeriods = CInt(Me.ParameterValue(0))
 
         ' Nothing is computed for an empty range or a period below one.
         If nNumRec <= 0 Or (mnPeriods < 1) Then Exit Sub
@@ -113,7 +121,7 @@ Public Class CSystemT3S2
                AndAlso nStdRSI(i - 1) >= 10 Then
 
                 ' The long marker is placed at this bar's close.
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.ssLong, i, afClose(i), ZenveLor.enuPCDChartZone.pzPriceRiMi)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, i, afClose(i), ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
             End If
         Next i

@@ -13,6 +13,21 @@ Public Class CSystemT3S3
     'Amount of periods required to obtain the Exp Moving Avg of the price bar
     Private mnPeriodsEMA As Integer
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("T3S3", "T3S3", "Long when the cumulative RSI is under 15 and the close is below its exponential moving average.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"RSI Periods", "Cumulative Periods", "EMA Periods"}, _
+            New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, _
+            New Single() {2, 3, 20})
+    End Sub
+
+    Private Sub ReadParameters(ByVal afParam() As Single)
+        mnPeriodsCumRSI = CInt(afParam(0))
+        mnPeriodsCumRSIAvg = CInt(afParam(1))
+        mnPeriodsEMA = CInt(afParam(2))
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim lRet As Integer
         Dim sErrorDescription As String
@@ -21,6 +36,7 @@ Public Class CSystemT3S3
 
         Try
 
+            ReadParameters(afMaxParm)
             '//The warm up will be equal to the greatest val of both indicators
             '//used in this system
             If mnPeriodsEMA > (mnPeriodsCumRSI + mnPeriodsCumRSIAvg) Then
@@ -95,6 +111,7 @@ Public Class CSystemT3S3
         Dim i As Integer
 
         nNumRec = lEndRec - lStartRec + 1
+        ReadParameters(ArrParameterValue)
 
         ' Any period below one ends the run without signals.
         If nNumRec <= 0 Or mnPeriodsCumRSI < 1 Or _
@@ -121,7 +138,7 @@ Public Class CSystemT3S3
             ' its EMA.
             If nCumulativeRSI(i) < 15 _
                AndAlso afClose(i) < nEMAClose(i) Then
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.ssLong, i, afClose(i), ZenveLor.enuPCDChartZone.pzPriceRiMi)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, i, afClose(i), ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             End If
         Next i
 

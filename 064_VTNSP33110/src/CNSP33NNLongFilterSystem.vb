@@ -12,6 +12,13 @@ Public Class CNSP33NNLongFilterSystem
 
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("NSP-33 Volatility Long Filter", "NSP33NNLF", "Buys while the 10-bar volatility-price ratio stays under 1.25 times the 100-bar ratio.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sFILE As String = ""
@@ -98,7 +105,7 @@ Public Class CNSP33NNLongFilterSystem
                 ' < 0.0225 gives a signal.
                 If afVolatilityPriceRatio(nBar) < 1.25 * afAvgVolatilityPriceRatio(nBar) Then
                     'add a buy signal
-                    Call oSignals.AddSignal(ZenveLor.enuSignals.BUY, nBar)
+                    Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nBar)
                 End If
             Next nBar
 

@@ -12,6 +12,13 @@ Public Class CNSP33ShortMFilterSystem
 
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("NSP-33 Short Monthly Filter", "NSP33SMF", "Monthly filter: holds while the 60-bar high-low span exceeds 7 average bar ranges now, 60 and 120 bars back, with no range spike.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sFILE As String = ""
@@ -154,7 +161,7 @@ Public Class CNSP33ShortMFilterSystem
                         'do nothing
                     Else
                         'add a buy sigma
-                        Call oSignals.AddSignal(ZenveLor.enuSignals.BUYATMARKET, nBar)
+                        Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nBar)
                     End If
                 End If
 

@@ -7,6 +7,13 @@ Imports ZenveLor
 Public Class CNSP33LongFilterSystem
 	Inherits CSystemBase
 
+	Public Sub New()
+		MyBase.New()
+		InitializeDescription("NSP-33 Long Filter", "NSP33LF", "Buys when the 40-bar range ratio, the opening gap, the volatility ratio and the pivot reading all pass.")
+		InitializeSystem(enuSystemClass.enuSystemClassTrend)
+		InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+	End Sub
+
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		'********************************************************************************
 		'Purpose:	Validate parameters used by the system
@@ -203,7 +210,7 @@ Public Class CNSP33LongFilterSystem
 				' nWarmup. With nStartRec 10 and a warmup of 105, the first possible signal is at
 				' bar 115.
 				If nBar >= nStartRec + nWarmup AndAlso nBar <= nEndRec Then
-					oSignals.AddSignal(enuSignals.Buy, nBar)
+					oSignals.AddSignal(enuSignals.enuSignalsLong, nBar)
 				End If
 			End If
 		Next nBar
@@ -313,6 +320,13 @@ End Class
 ''' </summary>
 Public Class CNSP33ShortFilterSystem
 	Inherits CSystemBase
+
+	Public Sub New()
+		MyBase.New()
+		InitializeDescription("NSP-33 Short Filter", "NSP33SF", "Sells when the 40-bar range ratio, the opening gap, the volatility ratio and the pivot reading all pass.")
+		InitializeSystem(enuSystemClass.enuSystemClassTrend)
+		InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+	End Sub
 
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		'********************************************************************************
@@ -480,7 +494,7 @@ Public Class CNSP33ShortFilterSystem
 				' would make low > lowest always false. Posting waits until nStartRec + nWarmup,
 				' though evaluation starts at nWarmup.
 				If nBar >= nStartRec + nWarmup AndAlso nBar <= nEndRec Then
-					oSignals.AddSignal(enuSignals.Sell, nBar)
+					oSignals.AddSignal(enuSignals.enuSignalsShort, nBar)
 				End If
 			End If
 		Next nBar
@@ -501,6 +515,13 @@ End Class
 ''' </summary>
 Public Class CNSP33LongMFilterSystem
 	Inherits CSystemBase
+
+	Public Sub New()
+		MyBase.New()
+		InitializeDescription("NSP-33 Long Monthly Filter", "NSP33LMF", "Monthly long filter: the trend range at six offsets and the spike, price and volume tests decide a buy.")
+		InitializeSystem(enuSystemClass.enuSystemClassTrend)
+		InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+	End Sub
 
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		'********************************************************************************
@@ -708,7 +729,7 @@ Public Class CNSP33LongMFilterSystem
 				' Bars before nStartRec + nWarmup are still evaluated, so the value carried from a
 				' month start is ready when posting begins; only the posting waits.
 				If nBar >= nStartRec + nWarmup AndAlso nBar <= nEndRec Then
-					oSignals.AddSignal(enuSignals.Buy, nBar)
+					oSignals.AddSignal(enuSignals.enuSignalsLong, nBar)
 				End If
 			End If
 		Next nBar

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CNSP33System
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("NSP-33", "NSP33", "Buys when a confirmed low pivot is higher than the one before it.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sFILE As String = ""
 
@@ -101,7 +108,7 @@ Public Class CNSP33System
                         'do nothing
                     Else
                         'add a buy sigma
-                        Call oSignals.AddSignal(ZenveLor.enuSignals.BUY, nBar)
+                        Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nBar)
                     End If
 
                 End If

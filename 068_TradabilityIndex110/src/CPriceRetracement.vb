@@ -10,6 +10,15 @@ Imports ZenveLor
 ''' </summary>
 Public Class CPriceRetracement
     Inherits CIndicatorBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Price Retracement", "PRT", "Move of the price against the prior move, in percent, n points back.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Point", "Price Type"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {POINT_MIN, 1})
+        InitializeParameterDisplaySettings(New Single() {POINT_MIN, PRICETYPE_MIN}, New Single() {POINT_MAX, PRICETYPE_MAX})
+        InitializeDisplaySettings(1, New String() {"Price Retracement"})
+    End Sub
     Public Enum enuPivotType As Short
         enuPivotTypePeak = 0
         enuPivotTypeValley

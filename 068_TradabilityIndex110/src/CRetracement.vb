@@ -11,6 +11,15 @@ Imports ZenveLor
 ''' </summary>
 Public Class CRetracement
     Inherits CIndicatorBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Retracement", "RET", "Percent of the last pivot leg that the price has retraced, for the chosen term and pivot point.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Term", "Point"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {enuTerm.enuTermMedium, POINT_MIN})
+        InitializeParameterDisplaySettings(New Single() {TERM_MIN, POINT_MIN}, New Single() {TERM_MAX, POINT_MAX})
+        InitializeDisplaySettings(1, New String() {"Retracement"})
+    End Sub
     Public Enum enuPivotType As Short
         enuPivotTypePeak = 0
         enuPivotTypeValley
@@ -180,7 +189,7 @@ Public Class CRetracement
 
         afDummy = afDummy1
 
-        aoArr = oIOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalcTypePivot, nSystemTerm, afDummy).ArrayIntegerData(CShort(nPivotType))
+        aoArr = oIOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, nSystemTerm, afDummy).ArrayIntegerData(CShort(nPivotType))
 
         If aoArr IsNot Nothing Then
             ReDim anRet(aoArr.GetLength(0) - 1)
@@ -244,9 +253,9 @@ End Class
 ''' 0 to 10.
 ''' </summary>
 Public Class ARM2_PivotPoint
-    Public anFound() As Integer
-    Public anPoint(,) As Integer
-    Public anType(,) As Integer
+    Public anFound(enuTerm.enuTermLong) As Integer
+    Public anPoint(enuTerm.enuTermLong, MAXNUM_PIVOTPOINT) As Integer
+    Public anType(enuTerm.enuTermLong, MAXNUM_PIVOTPOINT) As Integer
 
     Private Const MAXNUM_PIVOTPOINT As Integer = 10
     Public Sub GetPivotPionts(ByVal nToday As Integer, _

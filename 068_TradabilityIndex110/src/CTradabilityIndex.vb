@@ -10,6 +10,17 @@ Imports ZenveLor
 ''' </summary>
 Public Class CTradabilityIndex : Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Tradability Index Filter", "TI", "Scores how tradable the moving-average crossovers of the lookback window were, from the risk and reward of each trend leg.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(4, New String() {"Lookback Periods", "Short Periods", "Long Periods", "Tradability Level"}, _
+            New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+            New Single() {50, 5, 20, DEFAULT_TI_LEVEL})
+        InitializeDisplaySettings(3, New String() {"Tradability Index", "Tradable", "Tradability Level"}, _
+            New Color() {ColorTranslator.FromWin32(GREEN), ColorTranslator.FromWin32(BRIGHTPURPLE), ColorTranslator.FromWin32(DARKGREY)})
+    End Sub
+
 
     ''' <summary>
     ''' This is the final multiplier of the score. Together with PI it sets the scale that the level
@@ -326,7 +337,7 @@ Public Class CTradabilityIndex : Inherits CIndicatorBase
 
         oDPFunc = oDP
 
-        oScreenFunc = CType(oDPFunc.GetDPCalculation(enuDPCalculationType.OTSC_PEAKS_AND_VALLEYS, enuTerm.OTSC_TRADABLE, afArray), CCalculationsBase)
+        oScreenFunc = CType(oDPFunc.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermMedium, afArray), CCalculationsBase)
 
         If oScreenFunc Is Nothing Then
             Return False

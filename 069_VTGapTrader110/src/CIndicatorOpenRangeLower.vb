@@ -3,6 +3,15 @@
 ''' window hold 0, since fLowOR starts at 0.
 ''' </summary>
 Public Class CIndicatorOpenRangeLower : Inherits ZenveLor.CIndicatorBase
+
+  Public Sub New()
+    MyBase.New()
+    InitializeDescription("Open Range Lower", "GAP_RNG_DOWN", "The bottom of the opening range: the lowest price from the session open until the given hours and minutes after it.")
+    InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeParameters(2, New String() {"After Hour", "After Minute"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {0, 30})
+    InitializeDisplaySettings(1, New String() {"Open Range Lower"})
+  End Sub
+
   ''' <summary>
   ''' The calculation reads bar i-1 from nStartRec+1 on, so one bar is needed before any output.
   ''' </summary>

@@ -3,6 +3,15 @@
 ''' and bars before the first window hold 0.
 ''' </summary>
 Public Class CIndicatorOpenRangeUpper : Inherits ZenveLor.CIndicatorBase
+
+  Public Sub New()
+    MyBase.New()
+    InitializeDescription("Open Range Upper", "GAP_RNG_UP", "The top of the opening range: the highest price from the session open until the given hours and minutes after it.")
+    InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeParameters(2, New String() {"After Hour", "After Minute"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {0, 30})
+    InitializeDisplaySettings(1, New String() {"Open Range Upper"})
+  End Sub
+
   ''' <summary>
   ''' The calculation reads bar i-1 from nStartRec+1 on, so one bar is needed before any output.
   ''' </summary>

@@ -3,6 +3,15 @@
 ''' of each bar's volume relative to its day's average.
 ''' </summary>
 Public Class CRTAdjustedVolume : Inherits ZenveLor.CIndicatorBase
+
+  Public Sub New()
+    MyBase.New()
+    InitializeDescription("Adjusted Volume", "RTAV", "Intraday volume divided by the share of the day's volume that its time slot had over the last n full days.")
+    InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypeVolumeBased)
+    InitializeParameters(0, "Periods", ZenveLor.enuParamType.enuParamTypePeriod, 10)
+    InitializeDisplaySettings(1, New String() {"Adjusted Volume"})
+  End Sub
+
   Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
     Dim sNativeStack As String = String.Empty
     Try
@@ -30,7 +39,7 @@ Public Class CRTAdjustedVolume : Inherits ZenveLor.CIndicatorBase
       ReDim afAdjustedVol(oDP.ArrDate().Length - 1)
 
       Select Case oDP.Periodicity
-        Case ZenveLor.enuPeriodicity.epIntraDay
+        Case ZenveLor.enuPeriodicity.enuPeriodMinutes
           ' The division is floating and the Integer assignment rounds: Compression 5 gives 78,
           ' and 7 gives 56 (55.71). Other periodicities draw nothing.
           nLag = 390 / oDP.Compression
@@ -40,7 +49,7 @@ Public Class CRTAdjustedVolume : Inherits ZenveLor.CIndicatorBase
 
       If SeasonalAdj(oDP.ArrVolume, oDP.ArrDate, mafParamValue(0), nLag, afAdjustedVol) = False Then Exit Sub
 
-      oPlot.PlotFullHistogram(0, oDP.ArrDate().Length - 1, 1.0, afAdjustedVol, manLineColor(0), ZenveLor.enuLineStyle.lsSolid, 1, afAdjustedVol, afAdjustedVol)
+      oPlot.PlotFullHistogram(0, oDP.ArrDate().Length - 1, 1.0, afAdjustedVol, manLineColor(0), ZenveLor.enuLineStyle.enuLineStyleSolid, 1, afAdjustedVol, afAdjustedVol)
 
     Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
       ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -53,7 +62,7 @@ Public Class CRTAdjustedVolume : Inherits ZenveLor.CIndicatorBase
       Dim nLag As Integer
 
       Select Case oDP.Periodicity
-        Case ZenveLor.enuPeriodicity.epIntraDay
+        Case ZenveLor.enuPeriodicity.enuPeriodMinutes
           nLag = 390 / oDP.Compression
         Case Else
           ' Non-intraday data yields no filter array.

@@ -4,6 +4,13 @@
 ''' </summary>
 Public Class CStopGapFillTarget : Inherits ZenveLor.CStopBase
 
+  Public Sub New()
+    MyBase.New()
+    InitializeDescription("Gap Fill Target", "GFT", "Profit target at the given percent of the opening gap filled: 100 is the previous close, 0 the daily open.")
+    InitializeParameters(0, "Percent Fill", ZenveLor.enuParamType.enuParamTypeFloat, 100)
+    InitializeStop(False, True, ZenveLor.enuPriceUnit.enuPriceUnitPercent, True, True, False, ZenveLor.INSStops.enuEntryCalcOptions.enuEntry, False)
+  End Sub
+
   Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As ZenveLor.INSStops.TypeExitInfo)
     Dim sNativeStack As String = String.Empty
     Try
@@ -45,13 +52,13 @@ Public Class CStopGapFillTarget : Inherits ZenveLor.CStopBase
 
       ' The cases reading lEntryRec - 1 rely on the guard above keeping lEntryRec at 1 or more.
       Select Case mnEntryCalcOption
-        Case ZenveLor.INSStops.enuEntryCalcOptions.eEnter_ByStopEntryLimitPrice
+        Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
           'no adjustment needed
-        Case ZenveLor.INSStops.enuEntryCalcOptions.eEnter_AtOpenOfEntryBar
+        Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
           fEntryValue = oDP.Open(lEntryRec)
-        Case ZenveLor.INSStops.enuEntryCalcOptions.eEnter_AtCloseOfSignalBar
+        Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
           fEntryValue = oDP.Close(lEntryRec - 1)
-        Case ZenveLor.INSStops.enuEntryCalcOptions.eEnter_AtClose_PctStop_PlusMinimum
+        Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
           If bLong Then
             fEntryValue = oDP.High(lEntryRec - 1)
           Else
@@ -90,7 +97,7 @@ Public Class CStopGapFillTarget : Inherits ZenveLor.CStopBase
           If afSHC(i) >= tExitInfo.fCurrentProfitLevel Then
             ' The entry bar itself can trigger, since the scan starts at lEntryRec.
             tExitInfo.nExitBar = i
-            tExitInfo.nSigExit = ZenveLor.enuStops.ssPctGapFill
+            tExitInfo.nSigExit = ZenveLor.enuStops.enuStopFixedProfit
             Exit Sub
           End If
         Next
@@ -100,7 +107,7 @@ Public Class CStopGapFillTarget : Inherits ZenveLor.CStopBase
           'short trade is closed when the price goes below the target
           If afSLC(i) <= tExitInfo.fCurrentProfitLevel Then
             tExitInfo.nExitBar = i
-            tExitInfo.nSigExit = ZenveLor.enuStops.ssPctGapFill
+            tExitInfo.nSigExit = ZenveLor.enuStops.enuStopFixedProfit
             Exit Sub
           End If
         Next

@@ -11,6 +11,14 @@ Imports ZenveLor
 Public Class CSystemGapRange
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Gap Range", "GAPRNG", "Long when a bar closes above the opening range after trading into it, short when it closes below it.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"After Hour", "After Minute"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {0, 30})
+        InitializeDisplaySettings(2, New String() {"Open Range Lower", "Open Range Upper"})
+    End Sub
+
     ''' <summary>
     ''' One bar of history is enough. afMaxParm is not read.
     ''' </summary>
@@ -111,9 +119,9 @@ Public Class CSystemGapRange
         For nR = nStartRec To nEndRec
             ' The upper test runs first, so a bar meeting both tests gets only SignalKey1.
             If adClose(nR) > afTopOpenRange(nR) And adLow(nR) < afTopOpenRange(nR) Then
-                Call oSignals.AddSignal(enuSignals.SignalKey1, nR)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, nR)
             ElseIf adClose(nR) < afBottomOpenRange(nR) And adHigh(nR) > afBottomOpenRange(nR) Then
-                Call oSignals.AddSignal(enuSignals.SignalKey2, nR)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, nR)
             End If
         Next
 

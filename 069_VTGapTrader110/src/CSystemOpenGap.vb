@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CSystemOpenGap
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Open Gap", "OPENGAP", "Fades the opening gap: short on a down bar of a gap-up day, long on an up bar of a gap-down day, within the minutes after the open.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(0, "Minutes After Open", enuParamType.enuParamTypeInteger, 30)
+    End Sub
+
     ''' <summary>
     ''' One bar of history is enough. afMaxParm is not read.
     ''' </summary>
@@ -61,10 +68,10 @@ Public Class CSystemOpenGap
                 ' SignalKey2. And does not short-circuit, so DailyOpen and PrevClose run for every
                 ' bar.
                 If adClose(nR) < adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) > modGapTraderUtils.PrevClose(oDP, nR) And afAfterSession(nR) = 0 Then
-                    Call oSignals.AddSignal(enuSignals.SignalKey2, nR)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsShort, nR)
                 ElseIf adClose(nR) > adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) < modGapTraderUtils.PrevClose(oDP, nR) And afAfterSession(nR) = 0 Then
                     ' Mirror case: an up bar on a gap-down day.
-                    Call oSignals.AddSignal(enuSignals.SignalKey1, nR)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsLong, nR)
                 End If
 
             Next

@@ -8,6 +8,14 @@ Imports ZenveLor
 Public NotInheritable Class CFocusedCCI
   Inherits CIndicatorBase
 
+  Public Sub New()
+    MyBase.New()
+    InitializeDescription("Focused CCI", "FCCI", "CCI of the cycle-focused typical price, with its length taken from the measured dominant cycle.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+    InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 48})
+    InitializeDisplaySettings(1, New String() {"Focused CCI"})
+  End Sub
+
   Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
     Dim strNativeErrorInfo As String = String.Empty
 
@@ -39,7 +47,7 @@ Public NotInheritable Class CFocusedCCI
           asFilterLabels(2) = "-100"
 
           ' The labels must stay in the same order as the levels in afFilterData.
-          oPlot.PlotFullScaleCustom(3, afFilterData, asFilterLabels, afFocusedCCI, afFocusedCCI, False, oPlot.Palette(enuPCDPalette.eStandardScaling))
+          oPlot.PlotFullScaleCustom(3, afFilterData, asFilterLabels, afFocusedCCI, afFocusedCCI, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 
         End If
       End With

@@ -3,6 +3,13 @@ Imports ZenveLor
 
 Public Class CStopCTX1 : Inherits CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("CTX1 Stop", "CTX1S", "Exits a long when the 2-period RSI rises above 70 and a short when it falls below 30.")
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitNone, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 
 #Region "Member Variables"
 
@@ -72,7 +79,7 @@ Public Class CStopCTX1 : Inherits CStopBase
                         If oDP.ArrDate(lRec).Date <> Now.Date Or Now.TimeOfDay > New TimeSpan(15, 20, 0) Or
                            Now.TimeOfDay < New TimeSpan(8, 30, 0) Then
                             tExitInfo.nExitBar = lRec
-                            tExitInfo.nSigExit = enuStops.CTX1Stop
+                            tExitInfo.nSigExit = enuStops.enuStopSystemDefined
                             Exit Sub
                         End If
                     End If
@@ -85,7 +92,7 @@ Public Class CStopCTX1 : Inherits CStopBase
                     If oDP.ArrDate(lRec).Date <> Now.Date Or Now.TimeOfDay > New TimeSpan(15, 20, 0) Or
                        Now.TimeOfDay < New TimeSpan(8, 30, 0) Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.CTX1Stop
+                        tExitInfo.nSigExit = enuStops.enuStopSystemDefined
                         Exit Sub
                     End If
                 End If

@@ -3,6 +3,13 @@ Imports ZenveLor
 
 Public Class CSystemCTX1 : Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("CTX-1", "CTX1", "Long when the CCI turns up from below -100 on a bar that dipped a volatility below the 5-bar high, with a trend intensity over 95 and no gap.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, "CCI Periods", enuParamType.enuParamTypePeriod, 14)
+    End Sub
+
 
 #Region "Member Variables"
 
@@ -33,6 +40,7 @@ Public Class CSystemCTX1 : Inherits CSystemBase
 
             ' afMaxParm is left unchanged, so no parameter is offered for optimization; a
             ' filtered exception returns the default 0.
+            mnPeriods = CInt(ParameterValue(0))
             WarmupPeriod = mnPeriods
 
 
@@ -113,6 +121,7 @@ Public Class CSystemCTX1 : Inherits CSystemBase
         Dim afCCI() As Single
 
         'initializations
+        mnPeriods = CInt(ParameterValue(0))
         lCCIPeriods = mnPeriods
         ' Inclusive count, so records 10 to 19 give 10.
         lNumRecs = lEndRec - lStartRec + 1
@@ -188,7 +197,7 @@ Public Class CSystemCTX1 : Inherits CSystemBase
         End If
 
         If Not (oIndicators.indGapCounter(lStartRec, lEndRec - lStartRec + 1,
-                                        oDP.ArrOpen, afHigh, afLow, afClose, 2, 1, enuPriceUnit.PricePoint, 14, True, False,
+                                        oDP.ArrOpen, afHigh, afLow, afClose, 2, 1, enuPriceUnit.enuPriceUnitPoints, 14, True, False,
                                         afGap)) Then
             Exit Sub
         End If
@@ -231,14 +240,14 @@ Public Class CSystemCTX1 : Inherits CSystemBase
             If bFailed = False AndAlso bCanEnterLong = True AndAlso fPrevValue < fLowSignalBarrier AndAlso afDest(lRec) > fPrevValue Then
                 bNewCross = True
                 abFailedLong(lRec) = True
-                nEntryType = enuPCDEntryType.EntryLONG
+                nEntryType = enuSignals.enuSignalsLong
                 bCanEnterLong = False
                 bCanEnterShort = True
 
             ElseIf bFailed = False AndAlso bCanEnterShort = True AndAlso fPrevValue > fHighSignalBarrier AndAlso afDest(lRec) < fPrevValue Then
                 bNewCross = True
                 abFailedShort(lRec) = True
-                nEntryType = enuPCDEntryType.EntrySHORT
+                nEntryType = enuSignals.enuSignalsShort
                 ' A short crossing re-enables long entries directly, just as a long crossing
                 ' enables shorts.
                 bCanEnterLong = True
@@ -246,17 +255,17 @@ Public Class CSystemCTX1 : Inherits CSystemBase
 
             ElseIf fPrevValue > fLowSignalBarrier AndAlso afDest(lRec) < fLowSignalBarrier Then
                 'put in for future runs should failed doubletap system be used to trigger this system
-                If nEntryType = enuPCDEntryType.EntryLONG OrElse bInsufficientData Then
+                If nEntryType = enuSignals.enuSignalsLong OrElse bInsufficientData Then
                     ' Arming on a drop below -100 only happens after a long entry or before
                     ' any arming at all. After a short entry bCanEnterLong is already True.
-                    nEntryType = enuPCDEntryType.NoEntry
+                    nEntryType = enuSignals.enuSignalsNone
                     bCanEnterLong = True
                     bInsufficientData = False
                 End If
 
             ElseIf fPrevValue < fHighSignalBarrier AndAlso afDest(lRec) > fHighSignalBarrier Then
-                If nEntryType = enuPCDEntryType.EntrySHORT OrElse bInsufficientData Then
-                    nEntryType = enuPCDEntryType.NoEntry
+                If nEntryType = enuSignals.enuSignalsShort OrElse bInsufficientData Then
+                    nEntryType = enuSignals.enuSignalsNone
                     bCanEnterShort = True
                     bInsufficientData = False
                 End If
@@ -293,7 +302,7 @@ Public Class CSystemCTX1 : Inherits CSystemBase
                             If (afClose(lRec) < afHigh(lRec) - (afVolBand05(lRec) * 0.25)) Then
                                 ' The y value passed is the CCI reading, not a price, even
                                 ' though it goes to the price pane.
-                                oSignals.AddSignalToPlot(enuSignals.Long, lRec, afDest(lRec), enuPCDChartZone.PricePane)
+                                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lRec, afDest(lRec), enuPCDChartZone.enuChartZonePricePlot)
                             End If
                         End If
                     End If

@@ -7,6 +7,14 @@ Imports ZenveLor
 Public Class CVolWeightedMA
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Weighted Moving Average", "VWMA", "Moving average of the close weighted by volume.")
+        InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {20})
+        InitializeDisplaySettings(1, New String() {"VWMA"})
+    End Sub
+
     ' Calculate maximum warmup required
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 

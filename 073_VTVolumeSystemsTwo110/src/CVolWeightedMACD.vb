@@ -7,6 +7,14 @@ Imports ZenveLor
 Public Class CVolWeightedMACD
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Weighted MACD", "VWMACD", "Short volume weighted moving average less the long one.")
+        InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {12, 26})
+        InitializeDisplaySettings(1, New String() {"VWMACD"})
+    End Sub
+
     ' Check the validity of parameters 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 

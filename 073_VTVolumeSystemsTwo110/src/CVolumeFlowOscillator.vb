@@ -8,6 +8,14 @@ Imports ZenveLor
 Public Class CVolumeFlowOscillator
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Flow Oscillator", "VFO", "Volume-weighted average of the one-bar percent change in standard deviations, with a smoothed strength line.")
+        InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Periods", "Smoothing"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {20, 5})
+        InitializeDisplaySettings(3, New String() {"Volume Flow", "Strength", "Zero"})
+    End Sub
+
     ' Calculate maximum warmup required
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 

@@ -9,6 +9,14 @@ Imports ZenveLor
 Public Class CVolumeHeatIndicator
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Heat Indicator", "VHI", "Volume histogram coloured by the volume flow strength, green when strong up, blue when strong down, grey when flat.")
+        InitializeIndicator(ZenveLor.enuIndicatorType.enuIndicatorTypeVolumeBased)
+        InitializeParameters(4, New String() {"Periods", "Smoothing", "Bandwidth", "Grey Level"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {20, 5, 2, 128})
+        InitializeDisplaySettings(1, New String() {"Volume"})
+    End Sub
+
     ' Calculate maximum warmup required
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
 

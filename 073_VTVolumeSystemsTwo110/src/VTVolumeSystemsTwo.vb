@@ -1,6 +1,14 @@
 Public Class VolumeFlowCrossSystem
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Flow Cross", "VFOC", "Long when the fast volume flow crosses above the slow one, short when it crosses below.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"Periods", "Fast Smoothing", "Slow Smoothing"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {5, 12, 26})
+        InitializeDisplaySettings(2, New String() {"Fast Volume Flow", "Slow Volume Flow"})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
         ' The first bar with a signal is lStartRec + (this value - 1). With periods 5, 12 and 26
@@ -140,6 +148,14 @@ End Class
 Public Class CSystemVFOD
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Flow Divergence", "VFOD", "Long on a bullish and short on a bearish divergence between the price and the volume flow oscillator.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(7, New String() {"Periods", "Smoothing", "Indicator Pivot Sensitivity", "Indicator Pivot Periods", "Price Pivot Sensitivity", "Price Pivot Periods", "Tolerance"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {20, 5, 1, 14, 1, 14, 3})
+        InitializeDisplaySettings(3, New String() {"Volume Flow", "Divergence", "Pivots"})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
         Try
@@ -217,6 +233,14 @@ End Class
 
 Public Class CSystemVMACDC
     Inherits ZenveLor.CSystemBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Weighted MACD Cross", "VMACDC", "Long when the volume weighted MACD crosses above its signal line, short when it crosses below.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(3, New String() {"Signal Periods", "Short Periods", "Long Periods"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {9, 12, 26})
+        InitializeDisplaySettings(2, New String() {"VWMACD", "Signal"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
@@ -298,6 +322,14 @@ End Class
 
 Public Class CSystemVMACDD
     Inherits ZenveLor.CSystemBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume Weighted MACD Divergence", "VMACDD", "Long on a bullish and short on a bearish divergence between the price and the volume weighted MACD.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(7, New String() {"Short Periods", "Long Periods", "Indicator Pivot Sensitivity", "Indicator Pivot Periods", "Price Pivot Sensitivity", "Price Pivot Periods", "Tolerance"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {12, 26, 1, 14, 1, 14, 3})
+        InitializeDisplaySettings(3, New String() {"VWMACD", "Divergence", "Pivots"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty

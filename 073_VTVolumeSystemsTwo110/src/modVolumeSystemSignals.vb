@@ -428,14 +428,14 @@ Module modVolumeSystemSignals
 							End If
 							If bSignal Then
 								' Plot the bearish divergence signal on the price high of the second pivot.
-								oSignals.AddSignalToPlot(ZenveLor.enuSignals.BEARISH_DIVERGENCE, _
+								oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, _
 								  lLastBar, afHigh(lLastBar), _
-								  ZenveLor.enuPCDChartZone.Price_Ind_Volume_Zone)
+								  ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
 								' The signal is added twice: at the price in the price zone, and
 								' at the indicator value in the indicator zone.
-								oSignals.AddSignalToPlot(ZenveLor.enuSignals.BEARISH_DIVERGENCE, _
-								  lLastBar, afIndicator(lLastBar), ZenveLor.enuPCDChartZone.Ind_Zone)
+								oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, _
+								  lLastBar, afIndicator(lLastBar), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
 								If bPlot = True Then
 
@@ -535,13 +535,13 @@ Module modVolumeSystemSignals
 								End If
 								If bSignal Then
 									' Add a bullish signal for the system manager on the price low of the second pivot.
-									oSignals.AddSignalToPlot(ZenveLor.enuSignals.BULLISH_DIVERGENCE, _
+									oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, _
 									  lLastBar, afLow(lLastBar), _
-									  ZenveLor.enuPCDChartZone.Price_Ind_Volume_Zone)
+									  ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
-									oSignals.AddSignalToPlot(ZenveLor.enuSignals.BULLISH_DIVERGENCE, _
+									oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, _
 									  lLastBar, afIndicator(lLastBar), _
-									  ZenveLor.enuPCDChartZone.Ind_Zone)
+									  ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
 									If bPlot = True Then
 

@@ -10,6 +10,15 @@ Imports ZenveLor
 Public Class CDARSystem
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Breakout (Classic)", "DAR", "Long when the price breaks above an active Darvas box, short when it breaks below.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(4, New String() {"Close Breakout", "Close Breakdown", "Box Size", "Warning Line Percent"}, _
+            New enuParamType() {enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, New Single() {1, 1, 3, 10})
+        InitializeDisplaySettings(4, New String() {"Box", "Last Box", "Upper Warning", "Lower Warning"})
+    End Sub
+
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -82,9 +91,9 @@ Public Class CDARSystem
             If abActiveBox(lRec) = True Then
                 'signals
                 If (bCloseBreakout AndAlso oDP.Close(lRec) > afUB(lRec)) OrElse Not bCloseBreakout AndAlso oDP.High(lRec) > afUB(lRec) Then
-                    oSignals.AddSignal(enuSignals.Long, lRec)
+                    oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
                 ElseIf (bCloseBetween AndAlso oDP.Close(lRec) < afLB(lRec)) OrElse Not bCloseBetween AndAlso oDP.Low(lRec) < afLB(lRec) Then
-                    oSignals.AddSignal(enuSignals.Short, lRec)
+                    oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
                 End If
             End If
         Next

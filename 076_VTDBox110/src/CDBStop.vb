@@ -10,6 +10,14 @@ Imports ZenveLor
 Public Class CDBStop
     Inherits CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Box Classic Stop", "DBSTOP", "Stop a cushion below the bottom of the Darvas box for longs, above its top for shorts.")
+        InitializeParameters(2, New String() {"Cushion", "ATR Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {1, 14})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
+
     ''' <summary>
     ''' Box cache shared by GetStop and CalculateParam, rebuilt when msSymbol no longer matches
     ''' the data.
@@ -57,12 +65,12 @@ Public Class CDBStop
             ' GoThru keeps the passed entry value. The other options take the entry open, the
             ' prior close, or the prior low for longs and the prior high for shorts.
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.GoThru
-                Case INSStops.enuEntryCalcOptions.Open
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.Close
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.LowHigh
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong = True Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -96,7 +104,7 @@ Public Class CDBStop
                         If alDown(lRec - 1) > .fCurrentLossLevel And alDown(lRec) <= .fCurrentLossLevel Then
                             'we got stopped
                             .nExitBar = lRec
-                            .nSigExit = enuStops.DarvasBox
+                            .nSigExit = enuStops.enuStopLossPivot
                             Exit Sub
                         End If
                         ' calculate the stop for next bar
@@ -108,7 +116,7 @@ Public Class CDBStop
                         If alUp(lRec - 1) < .fCurrentLossLevel And alUp(lRec) >= .fCurrentLossLevel Then
                             'we got stopped
                             .nExitBar = lRec
-                            .nSigExit = enuStops.DarvasBox
+                            .nSigExit = enuStops.enuStopLossPivot
                             Exit Sub
                         End If
                         ' calculate the stop for next bar
@@ -138,12 +146,12 @@ Public Class CDBStop
             Dim bSuccess As Boolean = oSignals.GetNextTrade(0, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
             While bSuccess And lSigRec > 0
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.GoThru
-                    Case INSStops.enuEntryCalcOptions.Open
+                    Case INSStops.enuEntryCalcOptions.enuEntry
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryValue = oDP.Open(lSigRec)
-                    Case INSStops.enuEntryCalcOptions.Close
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryValue = oDP.Close(lSigRec - 1)
-                    Case INSStops.enuEntryCalcOptions.LowHigh
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLong = True Then
                             fEntryValue = oDP.Low(lSigRec - 1)
                         Else
@@ -198,15 +206,15 @@ Public Class CDBStop
             ' Converts the distance back into cushion units, the inverse of GetStop. With a
             ' distance of 2 and an ATR of 0.5 the cushion is 4. An unusable ATR leaves
             ' parameter 0 unchanged.
-            If mnUnit = enuPriceUnit.ATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Dim fCurrentAtr As Single = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 If fCurrentAtr > -1.0E+38 And fCurrentAtr < 1.0E+38 And fCurrentAtr > 0 Then
                     mafParamValue(0) = fStopPriceDistance / fCurrentAtr
                 End If
-            ElseIf mnUnit = enuPriceUnit.PercentPrice Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 ' With a distance of 2 and an entry of 50, the cushion is 4 percent.
                 mafParamValue(0) = 100 * fStopPriceDistance / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.Pip AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(0) = fStopPriceDistance / CSng(oDP.ProfitData.Pip)
             Else
                 mafParamValue(0) = fStopPriceDistance
@@ -220,9 +228,9 @@ Public Class CDBStop
     ''' <summary>
     ''' Returns 0 when the box cache cannot be built or does not reach the bar before lEntryRec.
     ''' </summary>
-    Private Function GetStop(ByVal oDP As INSDP, ByVal bLong As Boolean, ByVal lEntryRec As Integer, ByVal fEntryValue As Single) As Single
+    Private Function GetStop(ByVal oDP As CNSDPBase, ByVal bLong As Boolean, ByVal lEntryRec As Integer, ByVal fEntryValue As Single) As Single
         Dim fDistance As Single
-        If mnUnit = enuPriceUnit.ATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             Dim lengthAtr As Single = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
             If lengthAtr > -1.0E+38 And lengthAtr < 1.0E+38 And lengthAtr > 0 Then
                 fDistance = mafParamValue(0) * lengthAtr
@@ -230,9 +238,9 @@ Public Class CDBStop
                 ' With an entry of 50 this gives 0.5.
                 fDistance = fEntryValue * 0.01F
             End If
-        ElseIf mnUnit = enuPriceUnit.PercentPrice Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             fDistance = fEntryValue * mafParamValue(0) / 100
-        ElseIf mnUnit = enuPriceUnit.Pip AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fDistance = mafParamValue(0) * CSng(oDP.ProfitData.Pip)
         Else
             fDistance = mafParamValue(0)

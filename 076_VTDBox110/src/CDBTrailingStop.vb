@@ -8,11 +8,19 @@ Imports ZenveLor
 Public Class CDBTrailingStop
     Inherits CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Box Trailing Stop", "DBTSTOP", "Trails the stop at a percent of the height of the last Darvas box that the close broke out of.")
+        InitializeParameters(0, "Offset", enuParamType.enuParamTypeFloat, 0)
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(2, New String() {"Stop", "Step"})
+    End Sub
+
     ''' <summary>
     ''' Cached per symbol, one entry per bar. They are rebuilt when the symbol changes or when a
     ''' requested bar lies past the end of the cache.
     ''' </summary>
-    Private mafTops() As Single
+    Private mafTops() As Single = New Single() {}
     Private mafBottoms() As Single
     Private mabCompleteBox() As Boolean
 
@@ -24,16 +32,16 @@ Public Class CDBTrailingStop
             Try
                 Select Case mnUnit
 
-                    Case enuPriceUnit.Value
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sResult = "Darvas Box Trailing Stop with " & CStr(mafParamValue(0)) & " points offset."
 
-                    Case enuPriceUnit.Pct
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sResult = "Darvas Box Trailing Stop with " & CStr(mafParamValue(0)) & "% offset."
 
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sResult = "Darvas Box Trailing Stop with " & CStr(mafParamValue(0)) & " ATR."
 
-                    Case enuPriceUnit.RISKPIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sResult = "Darvas Box Trailing Stop with " & CStr(mafParamValue(0)) & " PIP."
                 End Select
 
@@ -88,7 +96,7 @@ Public Class CDBTrailingStop
                     ' A touch counts: a low (or close) equal to the stop exits.
                     If alLowHighArr(lIdx) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lIdx
-                        tExitInfo.nSigExit = enuStops.STOP_BOX_TRAIL
+                        tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                         Exit Sub
                     End If
 
@@ -100,7 +108,7 @@ Public Class CDBTrailingStop
 
                     If alHighLowArr(lIdx) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lIdx
-                        tExitInfo.nSigExit = enuStops.STOP_BOX_TRAIL
+                        tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                         Exit Sub
                     End If
 
@@ -286,7 +294,7 @@ Public Class CDBTrailingStop
     ''' Returns the default 0 if the boxes cannot be built, the cache does not reach lEntryRec, or
     ''' no earlier bar qualifies.
     ''' </summary>
-    Private Function GetStop(oDP As INSDP, ByVal bLong As Boolean, lEntryRec As Integer) As Single
+    Private Function GetStop(oDP As CNSDPBase, ByVal bLong As Boolean, lEntryRec As Integer) As Single
 
         Dim fBoxSize As Single
         Dim lLastBox As Integer

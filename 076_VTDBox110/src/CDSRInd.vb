@@ -8,6 +8,14 @@ Imports System.Drawing
 Public Class CDSRInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Box Classic Support\Resistance", "DBCSR", "Tops and bottoms of the classic Darvas boxes, with warning lines inside the box.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(0, "Warning Line Percent", enuParamType.enuParamTypeFloat, 10)
+        InitializeDisplaySettings(2, New String() {"Resistance", "Support"}, New Color() {Color.Blue, Color.Blue})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sDescription As String = String.Empty
 
@@ -67,10 +75,10 @@ Public Class CDSRInd
                     ' Warning line colours, styles and widths are fixed and do not follow the user
                     ' line settings.
                     oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afUnuasalHigh, ColorTranslator.ToOle(Color.Green), _
-                                             enuLineStyle.SOLID, 1S)
+                                             enuLineStyle.enuLineStyleSolid, 1S)
 
                     oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afUnuasalLow, ColorTranslator.ToOle(Color.Red), _
-                                             enuLineStyle.SOLID, 1S)
+                                             enuLineStyle.enuLineStyleSolid, 1S)
                 End If
 
             End If

@@ -7,6 +7,14 @@ Imports System.Drawing
 Public Class CDSRIndResistance
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Box Classic Resistance", "DBCR", "Tops of the classic Darvas boxes, with a warning line below them.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, "Warning Line Percent", enuParamType.enuParamTypeFloat, 10)
+        InitializeDisplaySettings(1, New String() {"Resistance"}, New Color() {Color.Blue})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sDescription As String = String.Empty
 
@@ -54,7 +62,7 @@ Public Class CDSRIndResistance
                     Next
 
                     oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afUnuasalHigh, ColorTranslator.ToOle(Color.Green), _
-                                                enuLineStyle.SOLID, 1S)
+                                                enuLineStyle.enuLineStyleSolid, 1S)
 
 
                 End If

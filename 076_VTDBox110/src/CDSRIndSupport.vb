@@ -8,6 +8,14 @@ Imports System.Drawing
 Public Class CDSRIndSupport
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Darvas Box Classic Support", "DBCS", "Bottoms of the classic Darvas boxes, with a warning line above them.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, "Warning Line Percent", enuParamType.enuParamTypeFloat, 10)
+        InitializeDisplaySettings(1, New String() {"Support"}, New Color() {Color.Blue})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sDescription As String = String.Empty
 
@@ -55,7 +63,7 @@ Public Class CDSRIndSupport
                     Next
 
                     oPlot.PlotPriceIndicator(0, oDP.NumRec - 1, afUnuasalLow, ColorTranslator.ToOle(Color.Red), _
-                                             enuLineStyle.SOLID, 1S)
+                                             enuLineStyle.enuLineStyleSolid, 1S)
                 End If
 
             End If

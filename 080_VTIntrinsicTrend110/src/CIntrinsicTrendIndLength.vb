@@ -9,6 +9,14 @@ Imports System.Drawing
 Public Class CIntrinsicTrendIndLength
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Length", "IT_LENGTH", "Number of bars since the last major pivot, the length of the current intrinsic trend.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Major Pivot Sense"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {3})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         '====================================================================================
         Const sSOURCE As String = "ValidParameters"
@@ -128,7 +136,7 @@ Public Class CIntrinsicTrendIndLength
             Call oPlot.PlotFullIndicator(0, oDP.NumRec - 1, _
                                            afSignal1, _
                                            Color.Black.ToArgb(), _
-                                           enuLineStyle.Solid, 1, _
+                                           enuLineStyle.enuLineStyleSolid, 1, _
                                            afTrendUp, afTrendLow _
                                            )
             '===================================================================================

@@ -9,6 +9,14 @@ Imports ZenveLor
 Public Class CIntrinsicTrendIndLine
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Line", "IT_LINE", "Regression line of the typical price from the last major pivot, with bands at a multiple of its residual deviation.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(3, New String() {"Major Pivot Sense", "Bandwidth", "Show Bands"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, New Single() {3, 2, 1})
+        InitializeDisplaySettings(3, New String() {"Up Trend", "Down Trend", "Bands"}, New Color() {Color.Green, Color.Red, Color.Blue})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         '====================================================================================
         Const sSOURCE As String = "ValidParameters"

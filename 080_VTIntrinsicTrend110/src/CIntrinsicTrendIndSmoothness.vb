@@ -8,6 +8,14 @@ Imports ZenveLor
 Public Class CIntrinsicTrendIndSmoothness
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Smoothness", "IT_SMOOTH", "How closely the price follows the intrinsic trend line since the last major pivot.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Major Pivot Sense"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {3})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     '=============================================================================================
     ' Function: ValidParameters
     ' Purpose: Performs parameter validation.
@@ -94,7 +102,7 @@ Public Class CIntrinsicTrendIndSmoothness
                 End If
             Next
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afR, Color.Black.ToArgb(), enuLineStyle.SolidLine, 1, _
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afR, Color.Black.ToArgb(), enuLineStyle.enuLineStyleSolid, 1, _
                                                        afBot, afTop)
 
 

@@ -9,6 +9,14 @@ Imports System.Math
 Public Class CIntrinsicTrendIndStrength
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Strength", "IT_STRENGTH", "Strength of the intrinsic trend, smoothed over the given periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Major Pivot Sense", "Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {3, 14})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     '=============================================================================================
     ' Function: ValidParameters
     ' Purpose: Performs parameter validation.
@@ -98,7 +106,7 @@ Public Class CIntrinsicTrendIndStrength
                 End If
             Next
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afMid, Color.Black.ToArgb(), enuLineStyle.SolidLine, 1, _
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afMid, Color.Black.ToArgb(), enuLineStyle.enuLineStyleSolid, 1, _
                                                        afTrendStrength, afBot)
 
 

@@ -9,6 +9,14 @@ Imports System.Math
 Public Class CIntrinsicTrendIndTrendQuality
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Quality", "IT_QUALITY", "Quality of the intrinsic trend from its correlation and band width, smoothed over the given periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(3, New String() {"Major Pivot Sense", "Bandwidth", "Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {3, 2, 14})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     '=============================================================================================
     ' Function: ValidParameters
     ' Purpose: Performs parameter validation.
@@ -101,7 +109,7 @@ Public Class CIntrinsicTrendIndTrendQuality
                 End If
             Next
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afMidLine, Color.Black.ToArgb(), enuLineStyle.SolidLine, 1, _
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afMidLine, Color.Black.ToArgb(), enuLineStyle.enuLineStyleSolid, 1, _
                                                        afLongMinusShort, afBottomThreshold)
 
 

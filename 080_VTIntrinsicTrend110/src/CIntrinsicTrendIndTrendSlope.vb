@@ -8,6 +8,14 @@ Imports ZenveLor
 Public Class CIntrinsicTrendIndTrendSlope
     Inherits CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Slope", "IT_SLOPE", "Slope of the intrinsic trend line over the given periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Major Pivot Sense", "Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {3, 14})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
+
     '=============================================================================================
     ' Function: ValidParameters
     ' Purpose: Performs parameter validation.
@@ -104,7 +112,7 @@ Public Class CIntrinsicTrendIndTrendSlope
                 End If
             Next
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afSlope, Color.Black.ToArgb(), enuLineStyle.SolidLine, 1, _
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afSlope, Color.Black.ToArgb(), enuLineStyle.enuLineStyleSolid, 1, _
                                                        afBot, afTop)
 
 

@@ -15,6 +15,14 @@ Public Class CIntrinsicTrendSysBandBounce
 
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Band Bounce", "ITBB", "Buys when the close returns to the front band of the intrinsic trend after a wait, sells when it returns to the background band.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(3, New String() {"Major Pivot Sense", "Bandwidth", "Delay Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {3, 2, 3})
+        InitializeDisplaySettings(3, New String() {"Up Trend", "Down Trend", "Bands"}, New Color() {Color.Green, Color.Red, Color.Blue})
+    End Sub
+
     ''' <summary>
     ''' Runs the whole data range with plotting switched on.
     ''' </summary>
@@ -161,11 +169,11 @@ Public Class CIntrinsicTrendSysBandBounce
             End If
 
             If bSwitchTrendUp = True Then
-                oSignals.AddSignal(enuSignals.BUY, i)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, i)
             End If
 
             If bSwitchTrendDown = True Then
-                oSignals.AddSignal(enuSignals.SELL, i)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, i)
             End If
 
             If bPlot Then
@@ -219,6 +227,14 @@ End Class
 ''' </summary>
 Public Class CIntrinsicTrendSysTrendLineBounce
     Inherits ZenveLor.CSystemBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Intrinsic Trend Line Bounce", "ITLB", "Buys when the close returns to the intrinsic trend line after a wait in an up trend, sells in a down trend.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"Major Pivot Sense", "Delay Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {3, 3})
+        InitializeDisplaySettings(2, New String() {"Up Trend", "Down Trend"}, New Color() {Color.Green, Color.Red})
+    End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, _
                                 ByVal oSignals As ZenveLor.CSignalsBase, _
@@ -338,11 +354,11 @@ Public Class CIntrinsicTrendSysTrendLineBounce
             End If
 
             If bSwitchTrendUp = True Then
-                oSignals.AddSignal(enuSignals.BUY, i)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, i)
             End If
 
             If bSwitchTrendDown = True Then
-                oSignals.AddSignal(enuSignals.SELL, i)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, i)
             End If
 
             If bPlot Then

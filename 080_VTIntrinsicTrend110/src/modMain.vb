@@ -19,4 +19,14 @@ Module modMain
     ''' </summary>
     Friend Const LOGFILE As String = "VelmeVik.log"
 
+    ''' <summary>
+    ''' Parameter slots of the intrinsic trend line indicator; the length indicator reads only the
+    ''' sensitivity.
+    ''' </summary>
+    Friend Enum ParameterIndex
+        Sensivity = 0
+        Bandwidth = 1
+        Shift = 2
+    End Enum
+
 End Module

@@ -9,6 +9,14 @@ Imports ZenveLor
 ''' </summary>
 Public Class CWTPivotStop
     Inherits CStopBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Wave Trader Pivot Stop", "WTPS", "Protective stop a margin beyond the last wave pivot before the entry, in ATRs, percent or pips.")
+        InitializeParameters(3, New String() {"Pivot Sensitivity", "ATR Periods", "Margin"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {2, 14, 0.5})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
     ''' <summary>
     ''' On entry tExitInfo.nExitBar holds the last bar to scan. On a hit it is replaced by the hit
     ''' bar and nSigExit is set; on no hit it is left unchanged.
@@ -46,15 +54,15 @@ Public Class CWTPivotStop
                 End If
             End If
 
-            If mnUnit = enuPriceUnit.AvgTrueRangeUnit Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 ' ATR is read at the bar before entry, so the margin uses only data known at
                 ' entry, e.g. 1.5 x ATR 0.80 = 1.20.
                 fDiff = mafParamValue(2) * oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
-            ElseIf mnUnit = enuPriceUnit.PercentUnit Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 ' The percent is of the pivot stop, not the entry, e.g. stop 49 at 1% gives 0.49.
                 fDiff = fStop * (mafParamValue(2) / 100)
-            ElseIf mnUnit = enuPriceUnit.PipFXUnit Then
-                If oDP.SymbolType = enuSymbolType.stForexMajor Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     ' Forex majors take the margin in pips, e.g. 20 x pip 0.0001 = 0.002.
                     fDiff = mafParamValue(2) * oDP.ProfitData.Pip
                 Else
@@ -102,7 +110,7 @@ Public Class CWTPivotStop
                         'Protective stop & loss signal
                         If fThreeBarLow(lRec) <= .fCurrentLossLevel Then
                             .nExitBar = lRec
-                            .nSigExit = enuStops.sgssWaveTraderPivotStop
+                            .nSigExit = enuStops.enuStopLossPivot
                             ' The first hit wins, and later bars are not examined.
                             Exit Sub
                         End If
@@ -112,7 +120,7 @@ Public Class CWTPivotStop
                         'Protective stop & loss signal
                         If fThreeBarHigh(lRec) >= .fCurrentLossLevel Then
                             .nExitBar = lRec
-                            .nSigExit = enuStops.sgssWaveTraderPivotStop
+                            .nSigExit = enuStops.enuStopLossPivot
                             Exit Sub
                         End If
                     Next lRec
@@ -159,12 +167,12 @@ Public Class CWTPivotStop
                         fStop = 0.98 * fEntryPrice
                     End If
 
-                    If mnUnit = enuPriceUnit.AvgTrueRangeUnit Then
+                    If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                         fDiff = mafParamValue(2) * oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
-                    ElseIf mnUnit = enuPriceUnit.PercentUnit Then
+                    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                         fDiff = fStop * (mafParamValue(2) / 100)
-                    ElseIf mnUnit = enuPriceUnit.PipFXUnit Then
-                        If oDP.SymbolType = enuSymbolType.stForexMajor Then
+                    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+                        If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                             fDiff = mafParamValue(2) * oDP.ProfitData.Pip
                         Else
                             fDiff = mafParamValue(2)
@@ -180,12 +188,12 @@ Public Class CWTPivotStop
                         fStop = 1.02 * fEntryPrice
                     End If
 
-                    If mnUnit = enuPriceUnit.AvgTrueRangeUnit Then
+                    If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                         fDiff = mafParamValue(2) * oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
-                    ElseIf mnUnit = enuPriceUnit.PercentUnit Then
+                    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                         fDiff = fStop * (mafParamValue(2) / 100)
-                    ElseIf mnUnit = enuPriceUnit.PipFXUnit Then
-                        If oDP.SymbolType = enuSymbolType.stForexMajor Then
+                    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+                        If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                             fDiff = mafParamValue(2) * oDP.ProfitData.Pip
                         Else
                             fDiff = mafParamValue(2)
@@ -248,15 +256,15 @@ Public Class CWTPivotStop
             ' price side of the pivot yields a negative margin.
             fDiff = IIf(bLong, fStop - fStopLevel, fStopLevel - fStop)
 
-            If mnUnit = enuPriceUnit.AvgTrueRangeUnit Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 ' Zero, negative and extreme ATR values are rejected, so no division by zero
                 ' occurs; in that case the parameter keeps its old value.
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then mafParamValue(2) = fDiff / fATR
-            ElseIf mnUnit = enuPriceUnit.PercentUnit Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(2) = 100 * fDiff / fStop
-            ElseIf mnUnit = enuPriceUnit.PipFXUnit Then
-                If oDP.SymbolType = enuSymbolType.stForexMajor Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     mafParamValue(2) = fDiff / oDP.ProfitData.Pip
                 Else
                     mafParamValue(2) = fDiff
