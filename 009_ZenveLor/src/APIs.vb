@@ -576,6 +576,12 @@ Public Interface INSDP
     ReadOnly Property ArrVolume() As Single()
     ReadOnly Property ArrDate() As Date()
     ReadOnly Property NumRec() As Integer
+    ReadOnly Property Symbol() As String
+    ReadOnly Property Country() As String
+    ReadOnly Property Exchange() As String
+    ReadOnly Property SymbolType() As enuSymbolType
+    ReadOnly Property Periodicity() As enuPeriodicity
+    ReadOnly Property Compression() As Short
 
     ReadOnly Property High(ByVal lRec As Integer) As Single
     ReadOnly Property Low(ByVal lRec As Integer) As Single

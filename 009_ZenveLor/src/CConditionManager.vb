@@ -14,6 +14,12 @@ Public Class CConditionManager
     Private moDBResults As dao.Database
     Private mcolConditions As SortedList
 
+    ''' <summary>oDBResults: the results database that holds the ConditionInfo table.</summary>
+    Public Sub New(ByVal oDBResults As dao.Database)
+        moDBResults = oDBResults
+        mcolConditions = New SortedList
+    End Sub
+
     Public Sub SetCondition(sCondition As String)
 
         Dim sMsg As String = String.Empty

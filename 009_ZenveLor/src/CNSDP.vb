@@ -110,12 +110,12 @@ Public MustInherit Class CNSDPBase
     ''' <remarks></remarks>
     Public MustOverride ReadOnly Property SupportsOptions() As Boolean Implements INSDP.SupportsOptions
 
-    Public MustOverride ReadOnly Property Symbol() As String
-    Public MustOverride ReadOnly Property Country() As String
-    Public MustOverride ReadOnly Property Exchange() As String
-    Public MustOverride ReadOnly Property SymbolType() As enuSymbolType
-    Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity
-    Public MustOverride ReadOnly Property Compression() As Short
+    Public MustOverride ReadOnly Property Symbol() As String Implements INSDP.Symbol
+    Public MustOverride ReadOnly Property Country() As String Implements INSDP.Country
+    Public MustOverride ReadOnly Property Exchange() As String Implements INSDP.Exchange
+    Public MustOverride ReadOnly Property SymbolType() As enuSymbolType Implements INSDP.SymbolType
+    Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity Implements INSDP.Periodicity
+    Public MustOverride ReadOnly Property Compression() As Short Implements INSDP.Compression
     Public MustOverride ReadOnly Property TickSize() As Double
     Public MustOverride ReadOnly Property NumRec() As Integer Implements INSDP.NumRec
     Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single

@@ -96,7 +96,7 @@ Public MustInherit Class CVotingSignalsBase
 
     'Child and aligned signals
     Public MustOverride Property NumChildSignals() As Integer Implements INSVotingSignals.NumChildSignals
-    Public MustOverride Property ChildSignals(ByVal nIndex As Integer) As CVotingSignalsBase
+    Public MustOverride Property ChildSignals(ByVal nIndex As Integer) As CVotingSignalsBase Implements INSVotingSignals.ChildSignals
     Public MustOverride Function GetAlignedSignals(ByRef aoAlignSignals() As CVotingSignalsBase) As Integer
     Public MustOverride Function GetSignals(ByVal sUniqueId As String) As CVotingSignalsBase
     Public MustOverride Function GetStrategySignals(ByVal sStrategy As String) As CVotingSignalsBase

@@ -103,6 +103,7 @@ Public Interface INSVotingSignals
     ''' This is read-write, so a parent block can set how many child signals it holds.
     ''' </summary>
     Property NumChildSignals() As Integer 'this will be used by a strategy block that calls child strategy blocks
+    Property ChildSignals(ByVal nIndex As Integer) As CVotingSignalsBase
 
     ''' <summary>
     ''' The array is filled ByRef, and the return value is an Integer.

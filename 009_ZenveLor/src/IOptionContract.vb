@@ -43,6 +43,8 @@ Public Interface IOptionContract
     ReadOnly Property Low() As Single
     ReadOnly Property Last() As Single
     ReadOnly Property PrevClose() As Single
+    ReadOnly Property PrevHigh() As Single
+    ReadOnly Property PrevLow() As Single
     ReadOnly Property Change() As Single
     ReadOnly Property ChangePct() As Single
     ReadOnly Property Volume() As Single

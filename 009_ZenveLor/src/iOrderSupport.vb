@@ -109,7 +109,7 @@ Imports System.Runtime.InteropServices
         ByVal anOrderActions As IOrder.enuOrderAction(), _
         ByVal asOrderRoutes As String(), _
         ByVal anOrderTIFs As IOrder.enuTimeInForce(), _
-        ByVal bAllowTimeTrigger As Boolean)
+        Optional ByVal bAllowTimeTrigger As Boolean = False)
     '''' <summary>
     '''' Remove a tTRADE_RESTRICTION entry from the SYMBOL TYPE.
     '''' </summary>

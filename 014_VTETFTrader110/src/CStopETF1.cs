@@ -14,6 +14,14 @@ public class CStopETF1 : CStopBase
 {
     private int mnPeriods = 0;
 
+    public CStopETF1()
+    {
+        InitializeDescription("ETF1 Stop", "ETF1Stop", "Exits a long on the first close above its simple moving average and a short on the first close below it.");
+        InitializeParameters(0, "SMA Periods", enuParamType.enuParamTypePeriod, 5);
+        InitializeDisplaySettings(0);
+        InitializeStop(false, true, enuPriceUnit.enuPriceUnitNone, false, false, false, INSStops.enuEntryCalcOptions.enuEntry, false);
+    }
+
     private static bool SetProjectError(Exception exceptionLocal)
     {
         ProjectData.SetProjectError(exceptionLocal);
@@ -27,6 +35,7 @@ public class CStopETF1 : CStopBase
         {
             float[] afClose = null;
             float[] afMAVal = null;
+            mnPeriods = checked((int)Math.Round(mafParamValue[0]));
             // With no more records than the average length there is no valid average, so no exit
             // is set and tExitInfo is left as passed in.
             if (oDP.NumRec <= mnPeriods)

@@ -7,7 +7,7 @@ using ZenveLor;
 namespace VTETFTrader110;
 
 /// <summary>
-/// Marks a negative signal on each bar where the CCI is below mfLevel and the close is below its
+/// Marks a long signal on each bar where the CCI is below mfLevel and the close is below its
 /// simple moving average.
 /// </summary>
 public class CSystemETF1 : CSystemBase
@@ -17,6 +17,17 @@ public class CSystemETF1 : CSystemBase
     private int mnPeriods = 0;
 
     private float mfLevel = 0.0f;
+
+    public CSystemETF1()
+    {
+        InitializeDescription("ETF1", "ETF1", "Long on each bar where the CCI is below its level and the close is below its simple moving average.");
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator);
+        InitializeParameters(0, "CCI Periods", enuParamType.enuParamTypePeriod, 14);
+        InitializeParameters(1, "SMA Periods", enuParamType.enuParamTypePeriod, 5);
+        InitializeParameters(2, "CCI Level", enuParamType.enuParamTypeFloat, -100);
+        InitializeOptimization(2, -300, 0, 25, false);
+        InitializeDisplaySettings(0);
+    }
 
     private static bool SetProjectError(Exception exceptionLocal)
     {
@@ -33,6 +44,7 @@ public class CSystemETF1 : CSystemBase
             int WarmupPeriod = default;
         try
         {
+            mnPeriods = checked((int)Math.Round(mafParamValue[0]));
             WarmupPeriod = mnPeriods;
         }
         catch (Exception exceptionLocal) when (SetProjectError(exceptionLocal) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref sNativeInfo))
@@ -77,6 +89,9 @@ public class CSystemETF1 : CSystemBase
         float[] afCCI = null;
         float[] afClose;
         float[] afSMA = null;
+        mnPeriods = checked((int)Math.Round(mafParamValue[0]));
+        mnSMAPeriods = checked((int)Math.Round(mafParamValue[1]));
+        mfLevel = mafParamValue[2];
         int lNumRec = checked(lEndRec - lStartRec + 1);
         afClose = oDP.ArrClose();
         // The check uses the SMA length only, so a CCI length longer than the range is left for
@@ -96,9 +111,9 @@ public class CSystemETF1 : CSystemBase
             // when the CCI test is false.
             if (afCCI[lRec] < mfLevel & afClose[lRec] < afSMA[lRec])
             {
-                // The signal is placed at the close and drawn above the bar. The same call is made
+                // The signal is placed at the close in the price plot. The same call is made
                 // whether or not bPlot is set.
-                oSignals.AddSignalToPlot(enuSignals.PCD_Neg, lRec, afClose[lRec], enuPCDChartZone.PCD_ABOVE);
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lRec, afClose[lRec], enuPCDChartZone.enuChartZonePricePlot);
             }
         }
     }

@@ -12,6 +12,14 @@ namespace VTRTM7110
 	/// </summary>
 	public class CStopRTM7 : CStopBase
 	{
+		public CStopRTM7()
+		{
+			InitializeDescription("RTM7 Stop", "RTM7Stop", "Exits a long on the first close above the 5-bar simple moving average and a short on the first close below it.");
+			InitializeParameters(0, new string[0], new enuParamType[0], new float[0]);
+			InitializeDisplaySettings(0);
+			InitializeStop(false, true, enuPriceUnit.enuPriceUnitNone, false, false, false, INSStops.enuEntryCalcOptions.enuEntry, false);
+		}
+
 		/// <summary>
 		/// Always returns true so the exception filter records the error in the VB project state
 		/// before deciding whether to catch.
@@ -55,7 +63,7 @@ namespace VTRTM7110
 					for (i = lEntryRec; i <= tExitInfo.nExitBar; i++) {
 						if (afClose[i] > afMovAvg[i]) {
 							tExitInfo.nExitBar = i;
-							tExitInfo.nSigExit = enuStops.RTMExitSig;
+							tExitInfo.nSigExit = enuStops.enuStopUserDefined;
 							return;
 						}
 					}
@@ -64,7 +72,7 @@ namespace VTRTM7110
 					for (i = lEntryRec; i <= tExitInfo.nExitBar; i++) {
 						if (afClose[i] < afMovAvg[i]) {
 							tExitInfo.nExitBar = i;
-							tExitInfo.nSigExit = enuStops.RTMExitSig;
+							tExitInfo.nSigExit = enuStops.enuStopUserDefined;
 							return;
 						}
 					}
@@ -83,7 +91,7 @@ namespace VTRTM7110
 			float[] afParams = new float[] { nParam, 4 };
 			// A persistent calculation on the data provider; the cast assumes oDP is a COTDPBase
 			// and throws otherwise.
-			oTmpCalc = oOTDP.GetDPCalculation(enuDPCalculationType.fftSimpleMovingAvg, enuTerm.Persistent, ref afParams);
+			oTmpCalc = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg, enuTerm.enuTermLong, ref afParams);
 			afMovAvg = oTmpCalc.ArraySingleData(0);
 		}
 

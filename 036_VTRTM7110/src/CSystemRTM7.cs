@@ -14,6 +14,17 @@ namespace VTRTM7110
 	{
 		private int mnPeriods;
 
+		public CSystemRTM7()
+		{
+			InitializeDescription("RTM7", "RTM7", "Long where the 6-bar RSI turns up from below 15 and short where it turns down from above 85, filtered by trend intensity, gap count and volatility.");
+			InitializeSystem(enuSystemClass.enuSystemClassOscillator);
+			InitializeParameters(0, new string[0], new enuParamType[0], new float[0]);
+			InitializeDisplaySettings(0);
+			// The signals start 6 bars (the RSI) into the range, and the trend intensity needs a
+			// further 60 + 30 bars before it holds values.
+			mnPeriods = 6 + 60 + 30;
+		}
+
 		private static bool SetProjectError(Exception exc)
 		{
 			ProjectData.SetProjectError(exc);
@@ -24,8 +35,7 @@ namespace VTRTM7110
 		{
 			string sNativeInfo = string.Empty;
 			try {
-				// mnPeriods is never assigned in this class, so the warmup is 0 unless it is set
-				// elsewhere.
+				// mnPeriods is set by the constructor.
 				return mnPeriods;
 			} catch (Exception _exc) when (SetProjectError(_exc) && modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), ref sNativeInfo)) {
 				modOTError.LogError(_exc, Information.Err().Number, Information.Err().Description, _exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + sNativeInfo, false);
@@ -103,7 +113,7 @@ namespace VTRTM7110
 			int nLookBackPeriods = 14;
 			int nMinCount = 2;
 			float fMinMove = 1.0f;
-			enuPriceUnit ePUGap = enuPriceUnit.ATRMultiple;
+			enuPriceUnit ePUGap = enuPriceUnit.enuPriceUnitATR;
 
 			if (!oIndicators.indHighestHigh(lStartRec, lEndRec - lStartRec + 1, ref afHigh, 5, ref afHighestHigh)) {
 				return;
@@ -205,10 +215,10 @@ namespace VTRTM7110
 					// a quarter of the 2-bar volatility below the high.
 					if (afLow[lRecNo] < afHighestHigh[lRecNo] - afVolatility[lRecNo] && afTII[lRecNo] > 95.0f && afUp[lRecNo] < 1.0f && afClose[lRecNo] < afHigh[lRecNo] - afVol2[lRecNo] * 0.25) {
 						// The signal is plotted at the RSI value, not at a price.
-						oSignals.AddSignalToPlot(enuSignals.SigBuy, lRecNo, afDest[lRecNo], enuPCDChartZone.MainChartZone);
+						oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lRecNo, afDest[lRecNo], enuPCDChartZone.enuChartZonePricePlot);
 					}
 				} else if (abSellZone[lRecNo] && afHigh[lRecNo] > afLowestLow[lRecNo] + afVolatility[lRecNo] && afTII[lRecNo] < 5.0f && afDown[lRecNo] < 1.0f && afClose[lRecNo] > afLow[lRecNo] + afVol2[lRecNo] * 0.25) {
-					oSignals.AddSignalToPlot(enuSignals.SigSell, lRecNo, afDest[lRecNo], enuPCDChartZone.MainChartZone);
+					oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lRecNo, afDest[lRecNo], enuPCDChartZone.enuChartZonePricePlot);
 				}
 			}
 		}

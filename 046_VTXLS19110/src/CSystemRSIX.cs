@@ -14,6 +14,15 @@ namespace VTXLS19110
     /// </summary>
     public class CSystemRSIX : CSystemBase
     {
+        public CSystemRSIX()
+        {
+            InitializeDescription("RSI-X", "RSIX", "Long where the RSI is at or below the oversold level and short where it is at or above the overbought level.");
+            InitializeSystem(enuSystemClass.enuSystemClassOscillator);
+            InitializeParameters(0, "RSI Periods", enuParamType.enuParamTypePeriod, 14);
+            InitializeParameters(1, "Oversold Level", enuParamType.enuParamTypeFloat, 30);
+            InitializeParameters(2, "Overbought Level", enuParamType.enuParamTypeFloat, 70);
+            InitializeDisplaySettings(0);
+        }
 
         /// <summary>
         /// Always returns true so the exception filter can record the error for Err() before the
@@ -138,12 +147,12 @@ namespace VTXLS19110
                 if (adblRSI[lCurRec] <= dblOS)
                 {
                     // Buy Signal
-                    oSignals.AddSignalToPlot(enuSignals.enuSignalBUY, lCurRec, adblClose[lCurRec]);
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCurRec, adblClose[lCurRec], enuPCDChartZone.enuChartZonePricePlot);
                 }
                 else if (adblRSI[lCurRec] >= dblOB)
                 {
                     // Sell Signal
-                    oSignals.AddSignalToPlot(enuSignals.enuSignalSELL, lCurRec, adblClose[lCurRec]);
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lCurRec, adblClose[lCurRec], enuPCDChartZone.enuChartZonePricePlot);
                 }
             }
         }
