@@ -893,6 +893,23 @@ Public MustInherit Class CExceptionBase
 
 #End Region
 
+    Protected Sub New()
+    End Sub
+
+    Protected Sub New(ByVal sMessage As String)
+        MyBase.New(sMessage)
+    End Sub
+
+    Protected Sub New(ByVal sMessage As String, ByVal oInnerException As Exception)
+        MyBase.New(sMessage, oInnerException)
+    End Sub
+
+    ''' <summary>nErrorCode: the program's number for the error, given back by ErrorCode.</summary>
+    Protected Sub New(ByVal nErrorCode As Integer, ByVal sMessage As String, ByVal oInnerException As Exception)
+        MyBase.New(sMessage, oInnerException)
+        mnErrorCode = nErrorCode
+    End Sub
+
 #Region " Public Members "
 
     ''' <summary>Error Code</summary>

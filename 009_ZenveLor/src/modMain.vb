@@ -32,4 +32,8 @@ Public Module modMain
     ''' The host's data server, through which plottables reach real-time data.
     ''' </summary>
     Public goIDataServer As IDataServer
+    ''' <summary>
+    ''' The voting engine library, set by its InitVotingEngine.
+    ''' </summary>
+    Public goIVotingEngineLib As IVotingEngineLib
 End Module

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CIndicatorDoubleStochastic
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Double Stochastic", "DStoch", "A stochastic of closes smoothed by an EMA, and a stochastic of that line smoothed again.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Range Periods", "EMA Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {14, 3})
+        InitializeDisplaySettings(2, New String() {"Double Stochastic", "Trigger"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Dim sCallStack As String = String.Empty
@@ -71,7 +78,7 @@ Public Class CIndicatorDoubleStochastic
             asLand(1) = "20"
             asLand(0) = "0"
 
-            oPlot.PlotFullScaleCustom(4, afBand, asLand, afLowBand, afHighBand, False, oPlot.Palette(enuPCDPalette.ePaletteUp2))
+            oPlot.PlotFullScaleCustom(4, afBand, asLand, afLowBand, afHighBand, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CIndicatorHullMA
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Hull Moving Average", "HullMA", "Weighted average, over the square root of the period, of twice the half-period WMA less the full-period WMA of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {16})
+        InitializeDisplaySettings(1, New String() {"Hull MA"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Dim sCallStack As String = String.Empty

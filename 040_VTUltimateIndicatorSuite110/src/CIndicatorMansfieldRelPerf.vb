@@ -11,6 +11,14 @@ Imports ZenveLor
 Public Class CIndicatorMansfieldRelPerf
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Mansfield Relative Strength", "MRPS", "The close relative to a reference symbol, as the percent deviation of that ratio from its own moving average.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Periods", "Reference Symbol"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString}, New Single() {52, 0})
+        InitializeParametersString(1, New Integer() {1}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Mansfield RS"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Dim sCallStack As String = String.Empty
@@ -78,7 +86,7 @@ Public Class CIndicatorMansfieldRelPerf
                 ' The second parameter is the comparison symbol. It is loaded as a US equity with
                 ' the same periodicity and compression. If the lookup fails, oDPComapred stays
                 ' Nothing and the function returns False below.
-                oDPComapred = oDP.GetDPEx(Me.ParameterValueString(1), "US", "", ZenveLor.enuSymbolType.enuSymbolTypeEquity, oDP.Periodicity, oDP.Compression)
+                oDPComapred = oDP.GetDPEx(Me.ParameterValueString(1), "US", "", ZenveLor.enuSymbolType.enuSymbolTypeStock, oDP.Periodicity, oDP.Compression)
             Catch ex
                 'Input string is not a valid ticker. Error handeling below
             End Try

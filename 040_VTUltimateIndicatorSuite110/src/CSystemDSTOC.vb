@@ -10,6 +10,13 @@ Imports ZenveLor
 Public Class CSystemDSTOC
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Double Stochastic System", "DSTOC", "Long when the double stochastic falls to the long level, short when it rises to the short level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(4, New String() {"Range Periods", "EMA Periods", "Long Level", "Short Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 3, 20, 80})
+        InitializeDisplaySettings(2, New String() {"Double Stochastic", "Trigger"})
+    End Sub
+
     Public Const FLT_FLOOR As Single = -3.4028235E+38F
 
     ''' <summary>
@@ -115,7 +122,7 @@ Public Class CSystemDSTOC
             afEntryLevels(1) = fLeveltoSh
             sLabels(1) = Format(fLeveltoSh, "0")
 
-            oPlot.PlotFullScaleCustom(2, afEntryLevels, sLabels, afLowBand, afHighBand, True, oPlot.Palette(enuPCDPalette.ePaletteUp2))
+            oPlot.PlotFullScaleCustom(2, afEntryLevels, sLabels, afLowBand, afHighBand, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
             oPlot.PlotFullIndicator(lStartRec, lEndRec, afEntry, manLineColor(0), manLineStyle(0), manLineWidth(0), afLowBand, afHighBand)
             oPlot.PlotFullIndicator(lStartRec, lEndRec, afExit, manLineColor(1), manLineStyle(1), manLineWidth(1), afLowBand, afHighBand)
@@ -141,9 +148,9 @@ Public Class CSystemDSTOC
 
             If afData(lRecord) <= fLevel1 AndAlso afData(lRecord - 1) > fLevel1 Then
                 ' The signal price is the level itself, not the bar's value.
-                oSignals.AddSignalToPlot(enuSignals.ecL, lRecord, fLevel1, enuPCDChartZone.ePCDChartZoneUnknown)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lRecord, fLevel1, enuPCDChartZone.enuChartZoneSystemPlot)
             ElseIf afData(lRecord) >= flevel2 AndAlso afData(lRecord - 1) < flevel2 Then
-                oSignals.AddSignalToPlot(enuSignals.eCS, lRecord, flevel2, enuPCDChartZone.ePCDChartZoneUnknown)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lRecord, flevel2, enuPCDChartZone.enuChartZoneSystemPlot)
             End If
 
         Next lRecord

@@ -12,6 +12,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CBaseLine
 	Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Ichi Base Line", "IC_BASE", "Midpoint of the highest high and the lowest low over the periods.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {26})
+		InitializeDisplaySettings(1, New String() {"Base Line"})
+	End Sub
 	
 	''' <summary>
 	''' A period below 2 is rejected. If an exception is caught and logged, the function returns the

@@ -12,6 +12,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CConversionLine
 	Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Ichi Conversion Line", "IC_CONV", "Midpoint of the highest high and the lowest low over the periods.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {9})
+		InitializeDisplaySettings(1, New String() {"Conversion Line"})
+	End Sub
 	
 	''' <summary>
 	''' Periods below 2 are rejected. An exception that is caught and logged leaves the default

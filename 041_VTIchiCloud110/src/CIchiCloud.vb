@@ -12,6 +12,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CIchiCloud
 	Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Ichi Cloud", "IC_CLOUD", "Leading span A (the mean of the conversion and base lines) and span B (a base line over its own periods), moved forward by the lead shift.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+		InitializeParameters(4, New String() {"Conversion Periods", "Base Periods", "Span B Periods", "Lead Shift"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, New Single() {9, 26, 52, 26})
+		InitializeDisplaySettings(2, New String() {"Span A", "Span B"})
+	End Sub
 	
 	''' <summary>
 	''' Parameter order: 0 conversion periods, 1 base periods, 2 span B periods, 3 lead shift. Only

@@ -11,6 +11,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CLaggingSpan
 	Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Ichi Lagging Span", "IC_LAG", "The close plotted the lag number of bars back.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeParameters(1, New String() {"Lag"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {26})
+		InitializeDisplaySettings(1, New String() {"Lagging Span"})
+	End Sub
 	
 	''' <summary>
 	''' A lag of 0 is allowed and reproduces the closes unchanged.

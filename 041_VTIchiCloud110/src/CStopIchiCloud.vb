@@ -13,6 +13,13 @@ Imports ZenveLor
 Public Class CStopIchiCloud
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Ichi Cloud Stop", "IchiStop", "Trailing stop that moves only on counter-trend candles: for a long, each down candle sets it at the candle low less the stop size.")
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeParameters(2, New String() {"Stop", "ATR Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {2, 14})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
+
     ''' <summary>
     ''' Shows parameter 0 with the unit's suffix. If an exception is logged here, the property
     ''' returns Nothing.
@@ -24,13 +31,13 @@ Public Class CStopIchiCloud
                 Dim sAns As String
 
                 Select Case mnUnit
-                Case enuPriceUnit.Point
+                Case enuPriceUnit.enuPriceUnitPoints
                     sAns = msName & " with a stop of " & mafParamValue(0).ToString & " points."
-                Case enuPriceUnit.Percent
+                Case enuPriceUnit.enuPriceUnitPercent
                     sAns = msName & " with a stop of " & mafParamValue(0).ToString & " percent."
-                Case enuPriceUnit.ATR
+                Case enuPriceUnit.enuPriceUnitATR
                     sAns = msName & " with a stop of " & mafParamValue(0).ToString & " ATR."
-                Case enuPriceUnit.PIP
+                Case enuPriceUnit.enuPriceUnitPip
                     sAns = msName & " with a stop of " & mafParamValue(0).ToString & " PIP."
                 Case Else
                     sAns = msName & " with a stop of " & mafParamValue(0).ToString & "."
@@ -79,17 +86,17 @@ Public Class CStopIchiCloud
                              ByVal fValue As Single) As Single
         Dim fAns As Single
         Dim fATR As Single
-        If mnUnit = enuPriceUnit.ATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             ' ATR uses the bar before lEntryRec, so callers must pass 1 or more. Parameter 1 is
             ' the ATR period.
             fATR = oDP.ATRex(lEntryRec - 1, CInt(mafParamValue(1)))
             ' A NaN or out-of-range ATR fails these tests and falls back to 1% of the base price.
             ' 2 ATR with an ATR of 1.5 gives 3.0.
             If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then fAns = fValue * fATR Else fAns = fEntryValue * 0.01F
-        ElseIf mnUnit = enuPriceUnit.Percent Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             ' Entry 50 at 4 percent gives 2.
             fAns = fEntryValue * fValue / 100
-        ElseIf mnUnit = enuPriceUnit.PIP AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fAns = fValue * CSng(oDP.ProfitData.Pip)
         Else
             fAns = fValue
@@ -140,7 +147,7 @@ Public Class CStopIchiCloud
             ' Bar 0 has no prior bar for the entry or ATR lookups. tExitInfo is returned
             ' untouched.
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             ' The initial stop is reported but cannot trigger an exit until the first
             ' counter-trend candle arms it.
             tExitInfo.bActive = False
@@ -168,12 +175,12 @@ Public Class CStopIchiCloud
 
             ' CurrentClose, and any value not listed, keeps the fEntryValue passed in.
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.PriorClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.CurrentOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.CurrentClose
-                Case INSStops.enuEntryCalcOptions.Undefined
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -193,7 +200,7 @@ Public Class CStopIchiCloud
                     ' Touching the level counts as a hit.
                     If tExitInfo.bActive AndAlso fLoExit(lIdx) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lIdx
-                        tExitInfo.nSigExit = enuStops.MMStopLos
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                     If fO(lIdx) > fC(lIdx) Then
@@ -225,7 +232,7 @@ Public Class CStopIchiCloud
                     ' Mirror of the long case: a high at or above the stop exits.
                     If tExitInfo.bActive AndAlso fHiExit(lIdx) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lIdx
-                        tExitInfo.nSigExit = enuStops.MMStopLos
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
                     If fO(lIdx) < fC(lIdx) Then
@@ -258,15 +265,15 @@ Public Class CStopIchiCloud
             Dim fCushion As Single
             Dim fATR As Single
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.PriorClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.CurrentOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.CurrentClose
-                Case INSStops.enuEntryCalcOptions.Undefined
+                Case INSStops.enuEntryCalcOptions.enuEntry
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -280,18 +287,18 @@ Public Class CStopIchiCloud
                 fCushion = GetCushion(lEntryRec, lEndRec, fEntryValue, fStopLevel, bLong)
             End If
 
-            If mnUnit = enuPriceUnit.ATR Then
+            If mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 fATR = oDP.ATRex(lEntryRec - 1, CInt(mafParamValue(1)))
                 ' If the ATR is invalid, parameter 0 is left unchanged.
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
                     mafParamValue(0) = fCushion / fATR
                     Exit Sub
                 End If
-            ElseIf mnUnit = enuPriceUnit.Percent Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
                 ' Single division, so an entry price of zero yields infinity or NaN instead of
                 ' raising an error.
                 mafParamValue(0) = 100 * fCushion / fEntryValue
-            ElseIf mnUnit = enuPriceUnit.PIP AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+            ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 mafParamValue(0) = fCushion / CSng(oDP.ProfitData.Pip)
             Else
                 mafParamValue(0) = fCushion
@@ -330,7 +337,7 @@ Public Class CStopIchiCloud
             Dim nDataStart As Integer
             Dim nStartTrade As Integer
             Dim nExit As Integer
-            Dim nDir As Short
+            Dim nDir As Integer
             Dim bHasValue As Boolean
             Dim nIdx As Integer
 
@@ -341,7 +348,7 @@ Public Class CStopIchiCloud
             Dim nPruneResult As Integer
 
             If oDP.NumRec <= 0 Then Exit Sub
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             fOP = oDP.ArrOpen()
             fCL = oDP.ArrClose()
             If mbUseClosePrice Then
@@ -363,13 +370,13 @@ Public Class CStopIchiCloud
 
             Do While bHasValue And nStartTrade > 0
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.PriorClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryPrice = oDP.Close(nStartTrade - 1)
-                    Case INSStops.enuEntryCalcOptions.CurrentOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryPrice = oDP.Open(nStartTrade)
-                    Case INSStops.enuEntryCalcOptions.CurrentClose
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         'fEntryPrice set up by signal logic above
-                    Case INSStops.enuEntryCalcOptions.Undefined
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLongTrade Then
                             fEntryPrice = oDP.Low(nStartTrade - 1)
                         Else

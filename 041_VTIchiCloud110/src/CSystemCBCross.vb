@@ -12,6 +12,13 @@ Imports ZenveLor
 Public Class CSystemCBCross
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Ichimoku Conversion/Base Cross", "IchiCBCross", "Long when the conversion line crosses above the base line, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(2, New String() {"Conversion Periods", "Base Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {9, 26})
+        InitializeDisplaySettings(2, New String() {"Conversion Line", "Base Line"})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sException As String = String.Empty
         Try
@@ -87,9 +94,9 @@ Public Class CSystemCBCross
             ' starting side. Lines equal on this bar give no signal. Buy markers sit at the prior
             ' base-line value and sell markers at the prior conversion-line value.
             If afCnv(i) > afBaseLine(i) AndAlso afCnv(i - 1) <= afBaseLine(i - 1) Then
-                oSignals.AddSignalToPlot(enuSignals.CBCrossBuy, i, afBaseLine(i - 1), enuPCDChartZone.ZOnChart1)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afBaseLine(i - 1), enuPCDChartZone.enuChartZonePricePlot)
             ElseIf afCnv(i) < afBaseLine(i) AndAlso afCnv(i - 1) >= afBaseLine(i - 1) Then
-                oSignals.AddSignalToPlot(enuSignals.CBCrossSell, i, afCnv(i - 1), enuPCDChartZone.ZOnChart1)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afCnv(i - 1), enuPCDChartZone.enuChartZonePricePlot)
             End If
         Next
 

@@ -10,6 +10,13 @@ Imports ZenveLor
 Public Class CSystemRedCouldBounce
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Ichimoku Red Cloud Bounce", "IchiRedCloudBounce", "Signals when the close breaks through, or pulls back to and closes outside, the bands an ATR multiple around leading span B.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(6, New String() {"Conversion Periods", "Base Periods", "Span B Periods", "Lead Shift", "ATR Multiple", "Lookback"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {9, 26, 52, 26, 1, 10})
+        InitializeDisplaySettings(4, New String() {"Span A", "Span B", "Upper Band", "Lower Band"})
+    End Sub
+
     ''' <summary>
     ''' Bars needed before signals: the largest of the parameter 5 window and the cloud periods 0 to
     ''' 3. Parameter 4 is the ATR multiple, not a period. If a caught exception ends this, the
@@ -153,10 +160,10 @@ Public Class CSystemRedCouldBounce
                 ' close above the upper band. Buy marks sit at SSB, sell marks at SSA.
                 If fKijunHHx(i) > 0 AndAlso fClose(i - 1) <= fSSB(i - 1) + fATR AndAlso fClose(i) > fSSAHH(i) Then
                     'Uptrend
-                    Call oSignals.AddSignalToPlot(enuSignals.BUYCLOSE, i, fSSB(i), enuPCDChartZone.PRICE)
+                    Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fSSB(i), enuPCDChartZone.enuChartZonePricePlot)
                 ElseIf fLow(i - 1) > fSSB(i - 1) + fATR AndAlso fLow(i) <= fSSAHH(i) AndAlso fClose(i) > fSSAHH(i) Then
                     'Pullback
-                    Call oSignals.AddSignalToPlot(enuSignals.BUYCLOSE, i, fSSB(i), enuPCDChartZone.PRICE)
+                    Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fSSB(i), enuPCDChartZone.enuChartZonePricePlot)
                 Else
                     Continue For
                 End If
@@ -165,10 +172,10 @@ Public Class CSystemRedCouldBounce
                 ' tested against the band below SSB.
                 If fKijunHHx(i) > 0 AndAlso fClose(i - 1) >= fSSA(i - 1) - fATR AndAlso fClose(i) < fSSBLL(i) Then
                     'Downtrend
-                    Call oSignals.AddSignalToPlot(enuSignals.SELLCLOSE, i, fSSA(i), enuPCDChartZone.PRICE)
+                    Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
                 ElseIf fHigh(i - 1) < fSSA(i - 1) - fATR AndAlso fHigh(i) >= fSSBLL(i) AndAlso fClose(i) < fSSBLL(i) Then
                     'Pullback
-                    Call oSignals.AddSignalToPlot(enuSignals.SELLCLOSE, i, fSSA(i), enuPCDChartZone.PRICE)
+                    Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
                 Else
                     Continue For
                 End If

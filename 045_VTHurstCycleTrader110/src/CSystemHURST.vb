@@ -6,6 +6,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemHURST
 	Inherits ZenveLor.CSystemBase
+
+	Public Sub New()
+		InitializeDescription("Hurst Cycle Trader", "HURST", "Long near the lower and short beyond the upper of fast and slow shifted moving average envelopes that agree, filtered by valid curved trend line breaks.")
+		InitializeSystem(enuSystemClass.enuSystemClassTrend)
+		InitializeParameters(15, New String() {"Fast Duration", "Slow Duration", "Fast Cycle Period", "Slow Cycle Period", "Fast ATR Width", "Slow ATR Width", "Shift", "Long Width Multiple", "Short Width Multiple", "Trend Line Min Bars", "Trend Line Max Bars", "Trend Line R-Squared", "Band Deviation", "MA Type", "ATR Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {10, 20, 5, 10, 1.5, 2.5, 5, 0.5, 0.5, 5, 32, 0.95, 1, 0, -1})
+		InitializeDisplaySettings(4, New String() {"Short Trend Line", "Long Trend Line", "Fast Cycle", "Slow Cycle"})
+	End Sub
 	
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 		Const FUNCTION_NAME As String = "WarmupPeriod"

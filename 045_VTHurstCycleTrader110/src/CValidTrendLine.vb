@@ -176,7 +176,7 @@ Public Sub CalcTrendline(lStartRec As Integer, lEndRec As Integer, oDP As INSDP,
                PlotAllData(oPlot, lNumRec, afLow(mlIndexRite), nDownColor, nDownWidth, nDownStyle, nUpColor, nUpWidth, nUpStyle)
                ' A zero break point means a line was found but no valid signal, so only the
                ' drawing is made.
-               If mlBreakPoint <> 0 Then oSignals.AddSignalToPlot(enuSignals.enuAVGLineBuy, mlBreakPoint, 0, enuPCDChartZone.enuPrice)
+               If mlBreakPoint <> 0 Then oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, mlBreakPoint, 0, enuPCDChartZone.enuChartZonePricePlot)
             End If
          End If
       End If
@@ -187,7 +187,7 @@ Public Sub CalcTrendline(lStartRec As Integer, lEndRec As Integer, oDP As INSDP,
             'Try to find a trendline from this point
             If FindTrendLine(lLast, lNumRec, afLow, afClose) Then
                PlotAllData(oPlot, lNumRec, afHigh(mlIndexRite), nDownColor, nDownWidth, nDownStyle, nUpColor, nUpWidth, nUpStyle)
-               If mlBreakPoint <> 0 Then oSignals.AddSignalToPlot(enuSignals.enuAVGLineSell, mlBreakPoint, 0, enuPCDChartZone.enuPrice)
+               If mlBreakPoint <> 0 Then oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, mlBreakPoint, 0, enuPCDChartZone.enuChartZonePricePlot)
             End If
          End If
       End If

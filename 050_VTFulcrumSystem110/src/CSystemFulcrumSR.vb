@@ -6,6 +6,13 @@ Imports ZenveLor
 Public Class CSystemFulcrumSR
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Fulcrum S/R", "FulcrumSR", "Marks each bar whose close lies within a cushion of ATRs of a recent confirmed pivot, and draws that support or resistance level.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(4, New String() {"Pivot Sensitivity (ATRs)", "Level Cushion (ATRs)", "Pivot Lookback", "ATR Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {2, 0.5, 50, 14})
+        InitializeDisplaySettings(1, New String() {"S/R Level"})
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         Dim sNativeExceptionInfo As String = String.Empty
         Try
@@ -101,7 +108,7 @@ Public Class CSystemFulcrumSR
                 If nPivotFound >= 0 And i >= nStartRec And i <= nEndRec And i > nPivotLookback Then
                     ' The pivot walk always starts at the start bar whatever nStartRec is, so the
                     ' range bounds only filter the output.
-                    oSignals.AddSignal(enuSignals.eSRLevel, i)
+                    oSignals.AddSignal(enuSignals.enuSignalsSRLevel, i)
                     ' The line is horizontal at the pivot price, from the pivot's bar to the
                     ' current bar.
                     If bPlot Then oPlot.PlotPriceLine(nPivotFound, fMemFound, i, fMemFound, ArrLineColor(0), ArrLineStyle(0), ArrLineWidth(0))

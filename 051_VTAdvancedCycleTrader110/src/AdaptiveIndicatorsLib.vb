@@ -605,6 +605,13 @@ End Class
 Public NotInheritable Class CAdaptRelStrengthIndex
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Adaptive RSI", "ARSI", "RSI whose period follows the dominant cycle of the close, between the minimum and maximum periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 30})
+        InitializeDisplaySettings(1, New String() {"Adaptive RSI"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotExBase, ByVal oSignals As ZenveLor.CVoteLineBase)
 
         ' Nothing is drawn when either period parameter is outside 1..NumRec or when fewer than
@@ -660,7 +667,7 @@ Public NotInheritable Class CAdaptRelStrengthIndex
                         afZeros(lRec) = 0
                     Next lRec
                     ' The count 3 matches the three entries in afPlotLevels and asLabels.
-                    oPlot.PlotFullScaleCustom(3, afPlotLevels, asLabels, afZeros, afZeros, False, oPlot.Palette(ZenveLor.enuPCDPalette.pcdDefault))
+                    oPlot.PlotFullScaleCustom(3, afPlotLevels, asLabels, afZeros, afZeros, False, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
                 End If
             End With

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CMarketMode
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Market Mode", "MMI", "Trend or cycle mode of the bar midpoint: beyond +1 or -1 the market trends, near 0 it cycles.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(4, New String() {"Min Periods", "Max Periods", "Trend Level", "Smoothing"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {10, 30, 1.5, 3})
+        InitializeDisplaySettings(4, New String() {"Market Mode", "Upper Trend Line", "Lower Trend Line", "Zero Line"})
+    End Sub
+
 
     ''' <summary>
     ''' Parameter slots are 0 Min Periods, 1 Max Periods, 2 Trend Level and 3 Smoothing. The first

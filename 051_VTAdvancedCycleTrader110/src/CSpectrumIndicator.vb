@@ -12,6 +12,13 @@ Imports ZenveLor
 Public Class CSpectrumIndicator
         Inherits CIndicatorBase
 
+        Public Sub New()
+            InitializeDescription("Spectrum", "SPECTRUM", "Autoregressive power spectrum of the close over cycle periods, drawn as a heat map; the entry filter is the dominant period.")
+            InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+            InitializeParameters(2, New String() {"Periods", "Max Cycles"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, New Single() {20, 40})
+            InitializeDisplaySettings(3, New String() {"Low Power", "Middle Power", "High Power"})
+        End Sub
+
     ''' <summary>
     ''' Inputs shared by every bar's work item. The fields are read-only and are only read by the
     ''' workers, so one instance serves all threads.

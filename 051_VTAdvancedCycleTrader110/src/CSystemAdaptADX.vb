@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CSystemAdaptADX
         Inherits CSystemBase
 
+        Public Sub New()
+            InitializeDescription("Adaptive Average Directional Movement Breakout", "AdaptADX", "When the adaptive ADX falls back through the level: long if +DI is above -DI, else short.")
+            InitializeSystem(enuSystemClass.enuSystemClassTrend)
+            InitializeParameters(3, New String() {"Min Periods", "Max Periods", "Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {10, 30, 30})
+            InitializeDisplaySettings(3, New String() {"ADX", "+DI", "-DI"})
+        End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Const zsFUNCTION_NAME As String = "AdvisorText(property)"
@@ -148,7 +155,7 @@ Public Class CSystemAdaptADX
             ' Implicit Single-to-String conversion gives the label for the level line.
             asLevel(0) = afLevel(0)
 
-            oPlot.PlotFullScaleCustom(1, afLevel, asLevel, afMin, afMax, True, oPlot.Palette(enuPCDPalette.SignalLine))
+            oPlot.PlotFullScaleCustom(1, afLevel, asLevel, afMin, afMax, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
             ' Plot ADX with Range:[0, 1]
             nLookback = modSystemSignals.GetStartIndex(afADX)
@@ -178,10 +185,10 @@ Public Class CSystemAdaptADX
             ' from comparing +DI and -DI on that bar.
             If afADX(i - 1) > fLevel AndAlso afADX(i) <= fLevel Then
                 If afPlusDIP(i) > afMinusDIP(i) Then
-                    oSignals.AddSignalToPlot(enuSignals.LongEnter, i, fLevel + 3, enuPCDChartZone.Indicator1)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fLevel + 3, enuPCDChartZone.enuChartZoneSystemPlot)
                 Else
                     ' Ties between +DI and -DI count as short.
-                    oSignals.AddSignalToPlot(enuSignals.ShortEnter, i, fLevel + 3, enuPCDChartZone.Indicator1)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fLevel + 3, enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             End If
         Next

@@ -8,6 +8,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemAdaptBOLC
         Inherits CSystemBase
+
+        Public Sub New()
+            InitializeDescription("Adaptive Bollinger Band Crossover", "AdaptBOLC", "Long when the low comes back above the lower band of an adaptive average after breaking it, short when the high comes back below the upper band.")
+            InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+            InitializeParameters(3, New String() {"Min Periods", "Max Periods", "Deviations"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {10, 30, 2})
+            InitializeDisplaySettings(3, New String() {"Average", "Upper Band", "Lower Band"})
+        End Sub
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const zsFUNCTION_NAME As String = "WarmupPeriod"
         Dim sNativeError As String = String.Empty
@@ -163,10 +170,10 @@ Public Class CSystemAdaptBOLC
             ' Long is checked first, so it wins over short on the same bar.
             If snOverSold <> 0 AndAlso afLow(j) > afDest4(j) Then
                 ' The marker is placed at the average price, not at the band.
-                oSignals.AddSignalToPlot(enuSignals.LongEnter, j, afDest1(j), enuPCDChartZone.Price)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, j, afDest1(j), enuPCDChartZone.enuChartZonePricePlot)
                 snOverSold = 0
             ElseIf snOverBought <> 0 AndAlso afHigh(j) < afDest3(j) Then
-                oSignals.AddSignalToPlot(enuSignals.ShortEnter, j, afDest1(j), enuPCDChartZone.Price)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, j, afDest1(j), enuPCDChartZone.enuChartZonePricePlot)
                 snOverBought = 0
             End If
         Next j

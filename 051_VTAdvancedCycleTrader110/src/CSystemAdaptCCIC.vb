@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CSystemAdaptCCIC
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Adaptive CCI Crossover", "AdaptCCIC", "Long when the adaptive CCI crosses back above -100, short when it crosses back below +100.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 30})
+        InitializeDisplaySettings(1, New String() {"Adaptive CCI"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText As String
         Get
             Dim sNativeInfo As String = String.Empty
@@ -153,7 +160,7 @@ Public Class CSystemAdaptCCIC
             ' With Option Strict Off, the 0 is converted to the string "0".
             asLabel(2) = 0
 
-            oPlot.PlotFullScaleCustom(3, aPlot, asLabel, afIndic, afIndic, True, oPlot.Palette(enuPCDPalette.pcdStandard))
+            oPlot.PlotFullScaleCustom(3, aPlot, asLabel, afIndic, afIndic, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStartIdx, lEndRec, afIndic, manLineColor(0), _
                                     manLineStyle(0), manLineWidth(0), afIndic, afIndic)
             oPlot.PlotFullSignals(oSignals, afIndic, afIndic)
@@ -182,7 +189,7 @@ Public Class CSystemAdaptCCIC
         Dim fPrev As Single
         Dim i As Integer
         Dim lStartIdx As Integer
-        Dim lPrevSignal As Integer = enuSignals.sigNone
+        Dim lPrevSignal As Integer = enuSignals.enuSignalsNone
         fPrev = 0
         lStartIdx = 0
 
@@ -206,25 +213,25 @@ Public Class CSystemAdaptCCIC
             If ((Not bNewSignal) And (bSetBuyToday) And (fPrev <= fLevel1) And (afData(i) > fLevel1)) Then
                 bNewSignalToday = True
                 ' The signal is drawn at the level value, not at the indicator value.
-                oSignals.AddSignalToPlot(enuSignals.sigBuy, i, fLevel1, enuPCDChartZone.PCD_MAINCHART)
-                lPrevSignal = enuSignals.sigBuy
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fLevel1, enuPCDChartZone.enuChartZonePricePlot)
+                lPrevSignal = enuSignals.enuSignalsLong
                 bSetBuyToday = False
                 bSetSellToday = True
             ElseIf ((Not bNewSignal) And (bSetSellToday) And (fPrev >= flevel2) And (afData(i) < flevel2)) Then
                 bNewSignalToday = True
-                oSignals.AddSignalToPlot(enuSignals.sigSell, i, flevel2, enuPCDChartZone.PCD_MAINCHART)
-                lPrevSignal = enuSignals.sigSell
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, flevel2, enuPCDChartZone.enuChartZonePricePlot)
+                lPrevSignal = enuSignals.enuSignalsShort
                 bSetSellToday = False
                 bSetBuyToday = True
             ElseIf ((fPrev >= fLevel1) And (afData(i) < fLevel1)) Then
-                If ((lPrevSignal = enuSignals.sigBuy) Or (bAllowFirstSignal)) Then
-                    lPrevSignal = enuSignals.sigNone
+                If ((lPrevSignal = enuSignals.enuSignalsLong) Or (bAllowFirstSignal)) Then
+                    lPrevSignal = enuSignals.enuSignalsNone
                     bSetBuyToday = True
                     bAllowFirstSignal = False
                 End If
             ElseIf ((fPrev <= flevel2) And (afData(i) > flevel2)) Then
-                If ((lPrevSignal = enuSignals.sigSell) Or (bAllowFirstSignal)) Then
-                    lPrevSignal = enuSignals.sigNone
+                If ((lPrevSignal = enuSignals.enuSignalsShort) Or (bAllowFirstSignal)) Then
+                    lPrevSignal = enuSignals.enuSignalsNone
                     bSetSellToday = True
                     bAllowFirstSignal = False
                 End If

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CSystemAdaptCCIP
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Adaptive Commodity Channel Index Peak", "AdaptCCIP", "Long when the adaptive CCI turns up below -100, short when it turns down above +100.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 30})
+        InitializeDisplaySettings(1, New String() {"Adaptive CCI"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText As String
         Get
             Dim sNativeInfo As String = String.Empty
@@ -176,7 +183,7 @@ Public Class CSystemAdaptCCIP
             aPlot(4) = fMax
             asLabel(4) = ""
 
-            oPlot.PlotFullScaleCustom(5, aPlot, asLabel, afIndic, afIndic, True, oPlot.Palette(enuPCDPalette.pcdStandard))
+            oPlot.PlotFullScaleCustom(5, aPlot, asLabel, afIndic, afIndic, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStartIdx, lEndRec, afIndic, manLineColor(0), manLineStyle(0), _
                                     manLineWidth(0), afIndic, afIndic)
 
@@ -203,7 +210,7 @@ Public Class CSystemAdaptCCIP
         Dim bSetSellToday As Boolean = False
         Dim fPrev As Single
         Dim i As Integer
-        Dim lPrevSignal As Integer = enuSignals.sigNone
+        Dim lPrevSignal As Integer = enuSignals.enuSignalsNone
 
         '   Look for crossovers
         i = lStartRec
@@ -216,26 +223,26 @@ Public Class CSystemAdaptCCIP
                 '   Buy Signal
                 bNewSignalToday = True
                 ' The signal is placed at the indicator value of the turning bar.
-                oSignals.AddSignalToPlot(enuSignals.sigBuy, i, afDest(i), enuPCDChartZone.PCD_MAINCHART)
-                lPrevSignal = enuSignals.sigBuy
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afDest(i), enuPCDChartZone.enuChartZonePricePlot)
+                lPrevSignal = enuSignals.enuSignalsLong
                 bSetBuyToday = False
                 bSetSellToday = True
             ElseIf (Not bNewSignal) And (afDest(i) < fPrev) And (fPrev > lLevel2) And (bSetSellToday) Then
                 '   Sell Signal
                 bNewSignalToday = True
-                oSignals.AddSignalToPlot(enuSignals.sigSell, i, afDest(i), enuPCDChartZone.PCD_MAINCHART)
-                lPrevSignal = enuSignals.sigSell
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afDest(i), enuPCDChartZone.enuChartZonePricePlot)
+                lPrevSignal = enuSignals.enuSignalsShort
                 bSetBuyToday = True
                 bSetSellToday = False
             ElseIf ((fPrev > lLevel1) And (afDest(i) < lLevel1)) Then
-                If ((lPrevSignal = enuSignals.sigBuy) Or (bAllowFirstSignal)) Then
-                    lPrevSignal = enuSignals.sigNone
+                If ((lPrevSignal = enuSignals.enuSignalsLong) Or (bAllowFirstSignal)) Then
+                    lPrevSignal = enuSignals.enuSignalsNone
                     bSetBuyToday = True
                     bAllowFirstSignal = False
                 End If
             ElseIf ((fPrev < lLevel2) And (afDest(i) > lLevel2)) Then
-                If ((lPrevSignal = enuSignals.sigSell) Or (bAllowFirstSignal)) Then
-                    lPrevSignal = enuSignals.sigNone
+                If ((lPrevSignal = enuSignals.enuSignalsShort) Or (bAllowFirstSignal)) Then
+                    lPrevSignal = enuSignals.enuSignalsNone
                     bSetSellToday = True
                     bAllowFirstSignal = False
                 End If

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CSystemAdaptRSIP
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Adaptive Relative Strength Index Peak", "AdaptRSIP", "Long when the adaptive RSI turns up below the buy level, short when it turns down above the sell level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(4, New String() {"Min Periods", "Max Periods", "Buy Level", "Sell Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {10, 30, 30, 70})
+        InitializeDisplaySettings(1, New String() {"Adaptive RSI"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText As String
         Get
             Dim sNativeInfo As String = String.Empty
@@ -172,7 +179,7 @@ Public Class CSystemAdaptRSIP
             aPlot(1) = fLevel2
             asLabel(1) = fLevel2
 
-            oPlot.PlotFullScaleCustom(2, aPlot, asLabel, afPeak, afPick, False, oPlot.Palette(enuPCDPalette.pcdStandard))
+            oPlot.PlotFullScaleCustom(2, aPlot, asLabel, afPeak, afPick, False, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStartIdx, lEndRec, afIndic, manLineColor(0), manLineStyle(0), manLineWidth(0), afPeak, afPick)
             oPlot.PlotFullSignals(oSignals, afPeak, afPick)
         End If
@@ -210,25 +217,25 @@ Public Class CSystemAdaptRSIP
             If (Not bNewSignal) And (bSetBuyToday) And (fPrev < fLevel1) And (afDest(i) > fPrev) Then                      '   Possible Buy Signal
                 bNewSignalToday = True
                 ' The signal is placed at the indicator value of the turning bar.
-                oSignals.AddSignalToPlot(enuSignals.sigBuy, i, afDest(i), enuPCDChartZone.PCD_MAINCHART)                   '   Buy Signal
-                lSignalNow = enuSignals.sigBuy
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afDest(i), enuPCDChartZone.enuChartZonePricePlot)                   '   Buy Signal
+                lSignalNow = enuSignals.enuSignalsLong
                 bSetBuyToday = False                                                                                       '   Don;t Look for another 'Buy' tomorrow
                 bSetSellToday = True
             ElseIf (Not bNewSignal) And (bSetSellToday) And (fPrev > fLevel2) And (afDest(i) < fPrev) Then                  '   Possible Sell
                 bNewSignalToday = True
-                oSignals.AddSignalToPlot(enuSignals.sigSell, i, afDest(i), enuPCDChartZone.PCD_MAINCHART)                  '   Sell Signal
-                lSignalNow = enuSignals.sigSell
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afDest(i), enuPCDChartZone.enuChartZonePricePlot)                  '   Sell Signal
+                lSignalNow = enuSignals.enuSignalsShort
                 bSetBuyToday = True
                 bSetSellToday = False                                                                                      '   Don;t Look for another 'Sell' tomorrow
             ElseIf (fPrev > fLevel1) And (afDest(i) < fLevel1) Then                                                          '   Reset 'Buy' Crossover
-                If (lSignalNow = enuSignals.sigBuy) Or (bAllowFirstSignal) Then
-                    lSignalNow = enuSignals.sigNone
+                If (lSignalNow = enuSignals.enuSignalsLong) Or (bAllowFirstSignal) Then
+                    lSignalNow = enuSignals.enuSignalsNone
                     bSetBuyToday = True
                     bAllowFirstSignal = False
                 End If
             ElseIf (fPrev < fLevel2) And (afDest(i) > fLevel2) Then                                                          '   Reset 'Sell' Crossover
-                If (lSignalNow = enuSignals.sigSell) Or (bAllowFirstSignal) Then
-                    lSignalNow = enuSignals.sigNone
+                If (lSignalNow = enuSignals.enuSignalsShort) Or (bAllowFirstSignal) Then
+                    lSignalNow = enuSignals.enuSignalsNone
                     bSetSellToday = True
                     bAllowFirstSignal = False
                 End If

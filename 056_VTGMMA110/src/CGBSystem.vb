@@ -8,6 +8,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CGBSystem
     Inherits CSystemBase
+
+    Public Sub New()
+        InitializeDescription("Guppy Standard Score", "GBSystem", "Long when the short-term gap score falls back through its level while the long-term score lies in its band above 0; short in mirror image.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Short-Term Level", "Long-Term Band"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {1, 2})
+        InitializeDisplaySettings(2, New String() {"Short-Term Score", "Long-Term Score"})
+    End Sub
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const sHeader = "CGBSystem.WarmupPeriod" : Dim sNativeErrInfo As String = String.Empty
         Try
@@ -37,7 +44,7 @@ Public Class CGBSystem
         Catch eErr As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo) : LogError(eErr, Err.Number, Err.Description, eErr.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrInfo, False) : End Try
     End Sub
 
-    Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As IOTSignals, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As IOTSystemPlot, ByVal bPlot As Boolean)
+    Private Sub RunSignals(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As IOTSignals, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean)
         ' With this few records the signal loop below would not run, so the indicators are not
         ' computed at all.
         If lNumRec < 87 Then Exit Sub
@@ -56,10 +63,10 @@ Public Class CGBSystem
             If afGMMADzScore(I) < mafParamValue(1) AndAlso afGMMADzScore(I) >= 0 AndAlso afGMMAD(I) >= 0 Then
                 ' Long fires when the short-group score drops through mafParamValue(0) from at or
                 ' above it.
-                If afGMMDzScore(I - 1) >= mafParamValue(0) AndAlso afGMMDzScore(I) < mafParamValue(0) Then oSignals.AddSignal(enuSignals.LN, I)
+                If afGMMDzScore(I - 1) >= mafParamValue(0) AndAlso afGMMDzScore(I) < mafParamValue(0) Then oSignals.AddSignal(enuSignals.enuSignalsLong, I)
             ElseIf afGMMADzScore(I) > -mafParamValue(1) AndAlso afGMMADzScore(I) <= 0 AndAlso afGMMAD(I) <= 0 Then
                 ' Mirror of the long test: the short-group score rises through -mafParamValue(0).
-                If afGMMDzScore(I - 1) <= -mafParamValue(0) AndAlso afGMMDzScore(I) > -mafParamValue(0) Then oSignals.AddSignal(enuSignals.SN, I)
+                If afGMMDzScore(I - 1) <= -mafParamValue(0) AndAlso afGMMDzScore(I) > -mafParamValue(0) Then oSignals.AddSignal(enuSignals.enuSignalsShort, I)
             End If
         Next I
 
@@ -72,7 +79,7 @@ Public Class CGBSystem
             ' below. Labels 3 and 4 carry no minus sign.
             afLevels(0) = 2 : afLevels(1) = 1 : afLevels(2) = 0 : afLevels(3) = -1 : afLevels(4) = -2
             asLevels(0) = "2 STD" : asLevels(1) = "1 STD" : asLevels(2) = "Mean" : asLevels(3) = "1 STD" : asLevels(4) = "2 STD"
-            oPlot.PlotFullScaleCustom(5, afLevels, asLevels, afGMMDzScore, afGMMDzScore, False, oPlot.Palette(enuPCDPalette.Standard))
+            oPlot.PlotFullScaleCustom(5, afLevels, asLevels, afGMMDzScore, afGMMDzScore, False, oPlot.Palette(enuPCDPalette.enuPalScale))
         End If
     End Sub
 End Class

@@ -9,6 +9,13 @@ Imports ZenveLor
 Public Class CGMMADInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("GMMAD Indicator", "GMMAD", "Summed gaps between paired EMAs within the short-term group and within the long-term group.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+        InitializeDisplaySettings(2, New String() {"Short-Term Gaps", "Long-Term Gaps"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sHeader = "CGMMADInd.ValidParameters" : Dim sNativeErrInfo As String = String.Empty
         Try

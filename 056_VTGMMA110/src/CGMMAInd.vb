@@ -9,6 +9,13 @@ Imports ZenveLor
 Public Class CGMMAInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("GMMA", "GMMA", "Guppy multiple moving averages: six short-term (3 to 15) and six long-term (30 to 60) EMAs of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+        InitializeDisplaySettings(12, New String() {"EMA 3", "EMA 5", "EMA 8", "EMA 10", "EMA 12", "EMA 15", "EMA 30", "EMA 35", "EMA 40", "EMA 45", "EMA 50", "EMA 60"}, New Color() {Color.Blue, Color.Blue, Color.Blue, Color.Blue, Color.Blue, Color.Blue, Color.Red, Color.Red, Color.Red, Color.Red, Color.Red, Color.Red})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sHeader = "CGMMAInd.ValidParameters" : Dim sNativeErrInfo As String = String.Empty
         Try

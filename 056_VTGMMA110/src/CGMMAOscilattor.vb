@@ -6,6 +6,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CGMMAOscilattor : Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("GMMA Oscillator", "GMMAOsc", "Sum of the six short-term EMAs less the sum of the six long-term EMAs, with an EMA signal line.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Signal Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {28})
+        InitializeDisplaySettings(2, New String() {"Oscillator", "Signal"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
       Dim sExceptionInfo As String = ""
       Try
