@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CPivotDirection
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Pivot Direction", "PivotDirection", "Direction of the latest Williams pivot, confirmed by a swing of the sensitivity times the ATR; 0 before the first pivot.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Pivot Sensitivity", "ATR Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, _
+                             New Single() {2, 14})
+        InitializeDisplaySettings(1, New String() {"Pivot Direction"})
+    End Sub
+
     ''' <summary>
     ''' Both the sense (parameter 0) and the ATR period (parameter 1) must be positive. If an
     ''' exception is caught, the result stays False.
@@ -41,9 +51,9 @@ Public Class CPivotDirection
             ' On failure nothing is drawn.
             If Me.CalculateIndicator(0, oDP.NumRec, ParameterValue(0), ParameterValue(1), oDP, oIndicators, afCalc) Then
 
-                oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afCalc, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0))
+                oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afCalc, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0), afCalc, afCalc)
 
-                oPlot.PlotFullScaleAuto(afCalc, 1.0#)
+                oPlot.PlotFullScaleAuto(afCalc, afCalc)
 
             End If
         Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -168,6 +178,16 @@ End Class
 ''' </summary>
 Public Class CPivotTarget
     Inherits ZenveLor.CIndicatorBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Pivot Target", "PivotTarget", "Dynamic profit targets from the average swing of the recent Williams pivots: the long target above and the short target below.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(5, New String() {"Pivot Sensitivity", "ATR Periods", "Pivot Count", "All Cycles", "Target Percentage"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat}, _
+                             New Single() {2, 14, 3, 1, 100})
+        InitializeDisplaySettings(2, New String() {"Long Target", "Short Target"})
+    End Sub
 
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean

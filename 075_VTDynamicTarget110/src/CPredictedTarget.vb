@@ -1,7 +1,6 @@
 Option Strict On
 
 Imports System.Runtime.InteropServices
-Imports ZenveLor.INSStops
 Imports ZenveLor
 
 ''' <summary>
@@ -11,6 +10,16 @@ Imports ZenveLor
 ''' </summary>
 Public Class CPredictedTarget
     Inherits CStopBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Predicted Target", "PredictedTarget", "Profit target at a Fibonacci, Tirone or Fibonacci extension level of the pivot target; the contingency level when no pivot target lies beyond the entry.")
+        InitializeParameters(7, New String() {"Pivot Sensitivity", "ATR Periods", "Pivot Count", "All Cycles", "Level Type", "Level Step", "Contingency Level"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
+                             New Single() {2, 14, 3, 1, 1, 2, 2})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Target"})
+    End Sub
 
     Public Overrides ReadOnly Property Summary() As String
         Get
@@ -98,14 +107,14 @@ Public Class CPredictedTarget
 
             Do While bGotSignal
                 Select Case mnEntryCalcOption
-                    Case enuEntryCalcOptions.calcOnNextOpen
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' Nothing more to do here..
-                    Case enuEntryCalcOptions.calcOnOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryPrice = oDP.Open(lEntryRec)
-                    Case enuEntryCalcOptions.calcOnClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryPrice = oDP.Close(lEntryRec - 1)
                     ' calcOnStop takes the prior bar's high for longs and its low for shorts.
-                    Case enuEntryCalcOptions.calcOnStop
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLongTrade Then
                             fEntryPrice = oDP.High(lEntryRec - 1)
                         Else
@@ -165,13 +174,13 @@ Public Class CPredictedTarget
             If Me.ParameterValue(1) <= 0 Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case enuEntryCalcOptions.calcOnNextOpen
+                Case INSStops.enuEntryCalcOptions.enuEntry
                 ' Nothing more to do here..
-                Case enuEntryCalcOptions.calcOnOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case enuEntryCalcOptions.calcOnClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case enuEntryCalcOptions.calcOnStop
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
                     Else
@@ -238,7 +247,7 @@ Public Class CPredictedTarget
                 For lRec = lEntryRec To tExitInfo.nExitBar
                     If afPrices(lRec) >= tExitInfo.fCurrentProfitLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.STP_PT_PREDICTIVE_TARGET
+                        tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                         Exit Sub
                     End If
                 Next lRec
@@ -254,7 +263,7 @@ Public Class CPredictedTarget
 
                     If afPrices(lRec) <= tExitInfo.fCurrentProfitLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.STP_PT_PREDICTIVE_TARGET
+                        tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                         Exit Sub
                     End If
                 Next lRec

@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CStopCustomTarget
     Inherits ZenveLor.CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Custom Target", "CustomTarget", "Profit target at a percentage of the pivot target; the contingency level when no pivot target lies beyond the entry.")
+        InitializeParameters(6, New String() {"Pivot Sensitivity", "ATR Periods", "Pivot Count", "All Cycles", "Target Percentage", "Contingency Level"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {2, 14, 3, 1, 100, 2})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Target"})
+    End Sub
+
     ''' <summary>
     ''' Only ever narrows tExitInfo.nExitBar: the shown code assigns it only when a hit is found at
     ''' or before the value passed in.
@@ -40,17 +50,17 @@ Public Class CStopCustomTarget
 
             ' Set entry price  based on mnEntryCalcOption:
             Select Case mnEntryCalcOption
-                Case INSStops.enuEntryCalcOptions.Manual
+                Case INSStops.enuEntryCalcOptions.enuEntry
                     ' Do nothing because entry price was passed into this routine'
-                Case INSStops.enuEntryCalcOptions.Open
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     ' Entry trade price is Open of 1st Out Trd Bar'
                     ' Open higher/lower - buy/sell'
                     fEntryValue = oDP.Open(lEntryRec)
-                Case INSStops.enuEntryCalcOptions.Close
+                Case INSStops.enuEntryCalcOptions.enuClose
                     ' Entry trade price is Close of  In Trd Sig Bar'
                     ' Setup date on Close and trade on Open'
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case INSStops.enuEntryCalcOptions.StopLimit
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     ' Entry trade price is Hi/Lo on Sig Bar (Bar Before 1st Out Bar)'
                     ' breaking above/below In Trd Sig bar'
                     ' Use Sig based breakout'
@@ -122,7 +132,7 @@ Public Class CStopCustomTarget
                 ' the target on bar 32, the exit becomes bar 32 with a Target signal.
                 If lBar <= tExitInfo.nExitBar Then
                     tExitInfo.nExitBar = lBar
-                    tExitInfo.nSigExit = enuStops.Target
+                    tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                 End If
             Else
                 If Me.UseClosePrice Then
@@ -138,7 +148,7 @@ Public Class CStopCustomTarget
                 Next lBar
                 If lBar <= tExitInfo.nExitBar Then
                     tExitInfo.nExitBar = lBar
-                    tExitInfo.nSigExit = enuStops.Target
+                    tExitInfo.nSigExit = enuStops.enuStopProfitPivot
                 End If
             End If
 
@@ -213,17 +223,17 @@ Public Class CStopCustomTarget
             Do While bTradeFound
                 ' Set entry price  based on mnEntryCalcOption:
                 Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.Manual
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' Do nothing because entry price was passed into this routine'
-                    Case INSStops.enuEntryCalcOptions.Open
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         ' Entry trade price is Open of 1st Out Trd Bar'
                         ' Open higher/lower - buy/sell'
                         fEntryValue = oDP.Open(lEntryRec)
-                    Case INSStops.enuEntryCalcOptions.Close
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         ' Entry trade price is Close of  In Trd Sig Bar'
                         ' Setup date on Close and trade on Open'
                         fEntryValue = oDP.Close(lEntryRec - 1)
-                    Case INSStops.enuEntryCalcOptions.StopLimit
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         ' Entry trade price is Hi/Lo on Sig Bar (Bar Before 1st Out Bar)'
                         ' breaking above/below In Trd Sig bar'
                         ' Use Sig based breakout'

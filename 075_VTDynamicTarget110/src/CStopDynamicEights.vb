@@ -2,7 +2,6 @@ Option Strict On
 
 Imports System.Math
 Imports System.Runtime.InteropServices
-Imports ZenveLor.INSStops
 Imports ZenveLor
 
 
@@ -14,6 +13,16 @@ Imports ZenveLor
 ''' </summary>
 Public Class CStopDynamicEights
     Inherits CStopBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Dynamic Rule of Eights", "DynamicEights", "Trailing stop that steps by the pivot target base, or by the entry-to-contingency distance, each time the price clears the next step.")
+        InitializeParameters(5, New String() {"Pivot Sensitivity", "ATR Periods", "Pivot Count", "All Cycles", "Contingency Level"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat}, _
+                             New Single() {2, 14, 3, 1, 2})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(2, New String() {"Stop", "Stop Step"})
+    End Sub
 
 
     Public Overrides ReadOnly Property Summary() As String
@@ -97,13 +106,13 @@ Public Class CStopDynamicEights
                 ' calcOnNextOpen keeps the price returned by GetNextTrade. calcOnStop takes the
                 ' prior bar's low for longs and its high for shorts.
                 Select Case mnEntryCalcOption
-                    Case enuEntryCalcOptions.calcOnNextOpen
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         ' Nothing more to do here..
-                    Case enuEntryCalcOptions.calcOnOpen
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryPrice = oDP.Open(lEntryRec)
-                    Case enuEntryCalcOptions.calcOnClose
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryPrice = oDP.Close(lEntryRec - 1)
-                    Case enuEntryCalcOptions.calcOnStop
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bLongTrade Then
                             fEntryPrice = oDP.Low(lEntryRec - 1)
                         Else
@@ -239,13 +248,13 @@ Public Class CStopDynamicEights
             If Me.ParameterValue(1) <= 0 Then Exit Sub
 
             Select Case mnEntryCalcOption
-                Case enuEntryCalcOptions.calcOnNextOpen
+                Case INSStops.enuEntryCalcOptions.enuEntry
                 ' Nothing more to do here..
-                Case enuEntryCalcOptions.calcOnOpen
+                Case INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case enuEntryCalcOptions.calcOnClose
+                Case INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case enuEntryCalcOptions.calcOnStop
+                Case INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -325,7 +334,7 @@ Public Class CStopDynamicEights
                     tExitInfo.fCurrentLossLevel = tExitInfo.fNextLossLevel
                     If tExitInfo.bActive And afStopLow(lRec) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.STP_MM_PROFIT_EIGHT
+                        tExitInfo.nSigExit = enuStops.enuStopEights
                         Exit Sub
                     End If
                     'Get the next PT level...
@@ -358,7 +367,7 @@ Public Class CStopDynamicEights
                     ' Mirror of the long side: the stop triggers when the high reaches the level.
                     If tExitInfo.bActive And afStopHigh(lRec) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
-                        tExitInfo.nSigExit = enuStops.STP_MM_PROFIT_EIGHT
+                        tExitInfo.nSigExit = enuStops.enuStopEights
                         Exit Sub
                     End If
                     'Get the next PT level...

@@ -6,6 +6,16 @@ Imports ZenveLor
 ''' </summary>
 Public Class CStopRatioLoss
     Inherits ZenveLor.CStopBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Ratio Loss", "RatioLoss", "Loss stop on the far side of the entry from the pivot target, at the ratio times the entry-to-target distance; the contingency level when no target lies beyond the entry.")
+        InitializeParameters(9, New String() {"Pivot Sensitivity", "ATR Periods", "Pivot Count", "All Cycles", "Level Type", "Level Step", "Ratio", "Contingency Level", "Custom Percentage"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {2, 14, 3, 1, 1, 2, 1, 2, 50})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
     
     ''' <summary>
     ''' Only narrows tExitInfo.nExitBar. The scan runs from the entry bar up to the nExitBar passed
@@ -43,14 +53,14 @@ Public Class CStopRatioLoss
             'Set entry price for stop calculation based on entry calc option
             Select Case mnEntryCalcOption
             ' The signal price passed in is kept as it is.
-            Case INSStops.enuEntryCalcOptions.ENTER_ON_SIGNAL
+            Case INSStops.enuEntryCalcOptions.enuEntry
                 '        Do nothing.
-            Case INSStops.enuEntryCalcOptions.ENTER_AT_OPEN
+            Case INSStops.enuEntryCalcOptions.enuOpen
                 fEntryValue = oDP.Open(lEntryRec)
-            Case INSStops.enuEntryCalcOptions.ENTER_AT_CLOSE
+            Case INSStops.enuEntryCalcOptions.enuClose
                 ' At-close entries use the previous bar's close, not the entry bar's close.
                 fEntryValue = oDP.Close(lEntryRec - 1)
-            Case INSStops.enuEntryCalcOptions.ENTER_AT_STOP
+            Case INSStops.enuEntryCalcOptions.enuHighLow
                 If bLong Then
                     fEntryValue = oDP.Low(lEntryRec - 1)
                 Else
@@ -124,7 +134,7 @@ Public Class CStopRatioLoss
                 For lBar = lEntryRec To tExitInfo.nExitBar
                     If fExitStopLineArray(lBar) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lBar
-                        tExitInfo.nSigExit = enuStops.NS_RATIO_STOP_LOSS
+                        tExitInfo.nSigExit = enuStops.enuStopLossPivot
                         Exit Sub
                     End If
                 Next
@@ -143,7 +153,7 @@ Public Class CStopRatioLoss
                 For lBar = lEntryRec To tExitInfo.nExitBar
                     If fExitStopLineArray(lBar) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lBar
-                        tExitInfo.nSigExit = enuStops.NS_RATIO_STOP_LOSS
+                        tExitInfo.nSigExit = enuStops.enuStopLossPivot
                         Exit Sub
                     End If
                 Next
@@ -248,13 +258,13 @@ Public Class CStopRatioLoss
                 Do While bNextTrade
                     'Set entry price for stop calculation based on entry calc option
                     Select Case mnEntryCalcOption
-                    Case INSStops.enuEntryCalcOptions.ENTER_ON_SIGNAL
+                    Case INSStops.enuEntryCalcOptions.enuEntry
                         '        Do nothing.
-                    Case INSStops.enuEntryCalcOptions.ENTER_AT_OPEN
+                    Case INSStops.enuEntryCalcOptions.enuOpen
                         fEntryPrice = oDP.Open(lEntryBar)
-                    Case INSStops.enuEntryCalcOptions.ENTER_AT_CLOSE
+                    Case INSStops.enuEntryCalcOptions.enuClose
                         fEntryPrice = oDP.Close(lEntryBar - 1)
-                    Case INSStops.enuEntryCalcOptions.ENTER_AT_STOP
+                    Case INSStops.enuEntryCalcOptions.enuHighLow
                         If bIsLong Then
                             fEntryPrice = oDP.Low(lEntryBar - 1)
                         Else

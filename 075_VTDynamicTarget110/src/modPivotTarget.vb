@@ -31,8 +31,8 @@ Public Class modPivotTarget
 
             ' The order of the parameter array must match what the PivotTarget calculation
             ' expects. CInt(True) is -1 in VB, so a True flag is sent as -1.0, not 1.0.
-            oCalculations = oOTDP.GetDPCalculation(enuDPCalculationType.PivotTarget, _
-                                                   enuTerm.Undefined, _
+            oCalculations = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationDynamicTarget, _
+                                                   enuTerm.enuTermNone, _
                                                    New Single() {CSng(nATRPeriods), _
                                                                  CSng(nPivotCount), _
                                                                  fPivotSense, _
@@ -44,7 +44,7 @@ Public Class modPivotTarget
                 ' Recalculates only when the cached result covers a different record count than
                 ' the data now holds.
                 If .ArrayNumRec(0) <> oDP.NumRec Then
-                    .Calculate(oOTDP)
+                    .Calculate(oOTDP, 0)
                 End If
 
                 ' If the recalculation still did not reach NumRec, the result is stale, so the

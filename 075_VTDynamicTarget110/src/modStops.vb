@@ -48,7 +48,7 @@ Module modStops
         ReDim aParams(0)
         aParams(0) = fParam
         oOTDP = DirectCast(oDP, COTDPBase)
-        oCalcs = oOTDP.GetDPCalculation(enuDPCalculationType.HighLowBarIndex, nTerm, aParams)
+        oCalcs = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, nTerm, aParams)
         anHighIndex = oCalcs.ArrayIntegerData(0) ' high bar index
         anLowIndex = oCalcs.ArrayIntegerData(1)  ' low bar index
         ' The point arrays are sized to the longer of the two index arrays. Only the first j
@@ -342,7 +342,7 @@ Module modStops
         Dim fATR As Single
         Dim fOffset As Single
 
-        If nUnit = enuPriceUnit.Volatility Then
+        If nUnit = enuPriceUnit.enuPriceUnitATR Then
             ' The ATR is read at the bar before the entry record.
             fATR = oDP.ATREx(nEntryRec - 1, nATRPeriods)
             ' Only finite positive ATR values are used. For example, a level of 2 with an ATR of
@@ -353,10 +353,10 @@ Module modStops
                 ' For example, an entry of 50 gives an offset of 0.5.
                 fOffset = fEntryValue * 0.01!
             End If
-        ElseIf nUnit = enuPriceUnit.Percent Then
+        ElseIf nUnit = enuPriceUnit.enuPriceUnitPercent Then
             ' For example, an entry of 200 at a level of 1.5 gives an offset of 3.
             fOffset = fEntryValue * fLevel / 100.0!
-        ElseIf (nUnit = enuPriceUnit.Pips) AndAlso (oDP.SymbolType = enuSymbolType.Forex) Then
+        ElseIf (nUnit = enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
             fOffset = fEntryValue * CSng(oDP.ProfitData.Pip)
         Else
             ' Pips on a non-forex symbol fall through to here, and fLevel is then used as a raw

@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CSystemMZBreakout
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Breakout", "MZBreakout", "Long when the close breaks up through the money zone high, short when it breaks down through the zone low.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(5, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Use Developing"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 0})
+        InitializeDisplaySettings(2, New String() {"Zone High", "Zone Low"})
+    End Sub
+
 
     ' *********************************************************************************
     '  Public Method:  WarmupPeriod()
@@ -28,7 +38,7 @@ Public Class CSystemMZBreakout
             ' method.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function
@@ -53,7 +63,7 @@ Public Class CSystemMZBreakout
         Catch oExcept As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Sub
@@ -78,7 +88,7 @@ Public Class CSystemMZBreakout
         Catch oExcept As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
 
@@ -140,7 +150,7 @@ Public Class CSystemMZBreakout
                                          bSeperateArrays) = False Then Exit Sub
 
         ' Plot the money zone in the system plot...
-        If bPlot Then Call oMoneyZone.Plot(oDP, oIndicators, oPlot)
+        If bPlot Then Call oMoneyZone.Plot(oDP, oIndicators, oPlot, Nothing)
         ' Only the returned arrays are used after this point.
         oMoneyZone = Nothing
 
@@ -154,14 +164,14 @@ Public Class CSystemMZBreakout
                 ' closed above it. For example, a prior low of 9.8, a line of 10.0 and a close of
                 ' 10.2 give BUY1 at 10.2. Both line arrays need at least nEndRec + 1 values,
                 ' because And evaluates both sides.
-                Call oSignals.AddSignalToPlot(enuSignals.BUY1, i, afClose(i))
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afClose(i), enuPCDChartZone.enuChartZonePricePlot)
 
                 ' Or look for money zone sell signal...
             ElseIf afHigh(i - 1) > afShortIndicator(i) And _
                    afClose(i) < afShortIndicator(i) Then
                 ' This is tested only when no buy fired. Each bar gets at most one signal, and a
                 ' buy wins over a sell.
-                Call oSignals.AddSignalToPlot(enuSignals.SELL1, i, afClose(i))
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afClose(i), enuPCDChartZone.enuChartZonePricePlot)
 
             End If
 

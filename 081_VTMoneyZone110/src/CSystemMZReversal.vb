@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CSystemMZReversal
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Reversal", "MZReversal", "Short when the close falls back under the money zone high, long when it rises back over the zone low.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(5, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Use Developing"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 0})
+        InitializeDisplaySettings(2, New String() {"Zone High", "Zone Low"})
+    End Sub
+
 
     ' *********************************************************************************
     '  Public Method:  WarmupPeriod()
@@ -28,7 +38,7 @@ Public Class CSystemMZReversal
             ' method.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function
@@ -53,7 +63,7 @@ Public Class CSystemMZReversal
         Catch oExcept As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Sub
@@ -78,7 +88,7 @@ Public Class CSystemMZReversal
         Catch oExcept As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
 
@@ -137,7 +147,7 @@ Public Class CSystemMZReversal
                                          bSeperateArrays) = False Then Exit Sub
 
         ' Plot the money zone in the system plot...
-        If bPlot Then Call oMoneyZone.Plot(oDP, oIndicators, oPlot)
+        If bPlot Then Call oMoneyZone.Plot(oDP, oIndicators, oPlot, Nothing)
         ' The scan below needs only the arrays, not the indicator.
         oMoneyZone = Nothing
 
@@ -151,7 +161,7 @@ Public Class CSystemMZReversal
                 ' For example, a prior close of 10.3 above a prior line of 10.0, and this close of
                 ' 9.9 below this bar's 10.0, give SELL1 at 9.9. Both arrays need at least nEndRec
                 ' + 1 values, because And evaluates both sides.
-                Call oSignals.AddSignalToPlot(enuSignals.SELL1, i, afClose(i))
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afClose(i), enuPCDChartZone.enuChartZonePricePlot)
 
                 ' Or look for money zone buy signal...
             ElseIf afClose(i - 1) < afShortIndicator(i - 1) And _
@@ -159,7 +169,7 @@ Public Class CSystemMZReversal
 
                 ' Reached only when no sell fired on this bar, so a sell wins when both conditions
                 ' hold.
-                Call oSignals.AddSignalToPlot(enuSignals.BUY1, i, afClose(i))
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afClose(i), enuPCDChartZone.enuChartZonePricePlot)
 
             End If
 

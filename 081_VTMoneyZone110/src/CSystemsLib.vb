@@ -41,7 +41,7 @@ Public Class CSystemsLib
             ' Only exceptions accepted by the filter are logged. Others propagate to the caller.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Sub
@@ -60,7 +60,7 @@ Public Class CSystemsLib
                 ' After logging, the getter ends without a Return and so yields 0.
                 Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                               oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
             End Try
         End Get
 
@@ -78,7 +78,7 @@ Public Class CSystemsLib
                 ' After logging, the getter ends without a Return and so yields Nothing.
                 Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                               oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
             End Try
         End Get
     End Property
@@ -95,7 +95,7 @@ Public Class CSystemsLib
                 ' After logging, the getter yields Nothing.
                 Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                               oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
             End Try
         End Get
     End Property

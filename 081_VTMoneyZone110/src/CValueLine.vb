@@ -7,6 +7,16 @@ Imports ZenveLor
 Public Class CValueLine
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Value Line", "VL", "The value line of each period: the middle of its money zone, the price range that traded the most volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(5, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Number of Lines"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 10})
+        InitializeDisplaySettings(1, New String() {"Value Line"})
+    End Sub
+
 
     ' *********************************************************************************
     '  Public Method:  ValidParameters()
@@ -52,7 +62,7 @@ Public Class CValueLine
             ' invalid setting.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function
@@ -99,7 +109,7 @@ Public Class CValueLine
             ' Only exceptions accepted by the filter are logged. Others leave Plot.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
 
@@ -144,7 +154,7 @@ Public Class CValueLine
             ' After logging, this yields False, so the calling system exits without signals.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                                oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function

@@ -7,6 +7,16 @@ Imports ZenveLor
 Public Class CVolumeAtPrice
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume At Price", "VAP", "The price that traded the most volume in each period, with the volume profile of the latest periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(5, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Number of Profiles"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 1})
+        InitializeDisplaySettings(2, New String() {"Volume at Price", "Volume Profile"})
+    End Sub
+
 
 
     ' *********************************************************************************
@@ -49,7 +59,7 @@ Public Class CVolumeAtPrice
             ' After logging, the function yields False, the same as an invalid setting.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function
@@ -97,9 +107,9 @@ Public Class CVolumeAtPrice
             ' OUTPUTUNIT is held as a number and cast to an enuMoneyZoneUnit value.
             Dim enuOutputUnit As enuMoneyZoneUnit = CType(Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.OUTPUTUNIT), enuMoneyZoneUnit)
 
-            ' Relies on the order of enuDataPeriodicities. Every value up to DAILY takes the daily
-            ' lookback, and every larger one takes the intraday lookback.
-            If oDP.Periodicity <= enuDataPeriodicities.DAILY Then
+            ' Relies on the order of enuPeriodicity. Daily and every longer periodicity take the
+            ' daily lookback, and every shorter one takes the intraday lookback.
+            If oDP.Periodicity >= enuPeriodicity.enuPeriodDaily Then
                 nLookback = Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.DLYLOOKBACK)
             Else
                 nLookback = Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.INTLOOKBACK)
@@ -115,7 +125,7 @@ Public Class CVolumeAtPrice
                                        Me.ArrLineColor(enuVOLUMEATPRICE_LINENUMBERS.VOLUMEPROFILELLINENUMBERFIRST), _
                                        Me.ArrLineStyle(enuVOLUMEATPRICE_LINENUMBERS.VOLUMEPROFILELLINENUMBERFIRST), _
                                        Me.ArrLineWidth(enuVOLUMEATPRICE_LINENUMBERS.VOLUMEPROFILELLINENUMBERFIRST), _
-                                       False, enuMoneyZoneBoundaries.EDGE)
+                                       False, enuMoneyZoneBoundaries.enuDefault)
             End If
 
         Catch oExcept As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
@@ -123,7 +133,7 @@ Public Class CVolumeAtPrice
             ' profile is not drawn.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                           oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
 
@@ -168,7 +178,7 @@ Public Class CVolumeAtPrice
             ' After logging, this yields False, so callers treat the data as unavailable.
             Call modOTError.LogError(oExcept, Err.Number, Err.Description, _
                                                oExcept.StackTrace & vbNewLine & vbNewLine & _
-                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, )
+                                               "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
 
     End Function

@@ -9,6 +9,16 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public NotInheritable Class CMFLO
     Inherits CIndicatorBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("MFLO", "MFLO", "The exponential average of the close times the exponential average of the volume, over the same periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeVolumeBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {10})
+        InitializeDisplaySettings(1, New String() {"MFLO"})
+    End Sub
     '
     ' ### Custom Indicator Code ###
     '

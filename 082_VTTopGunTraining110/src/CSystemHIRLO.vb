@@ -10,6 +10,16 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class CSystemHIRLO
     Inherits CSystemBase
+
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("HIRLO", "HIRLO", "Buy on a bullish reversal candle that closes above the previous bullish reversal close, sell on a bearish one that closes below the previous bearish reversal close.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {10})
+        InitializeDisplaySettings(0)
+    End Sub
     '
     ' ### Custom System Code ###
     '
@@ -167,7 +177,7 @@ Public Class CSystemHIRLO
                 If aClose(nRecNum - 1) < aOpen(nRecNum - 1) Then
                     If fOldHigh < fCurrentHIGH Then
                         ' The signal price is this record's close.
-                        oSignals.AddSignalToPlot(enuSignals.BuySignal, nRecNum, aClose(nRecNum), enuPCDChartZone.None)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRecNum, aClose(nRecNum), enuPCDChartZone.enuChartZoneNone)
                     End If
                 End If
             End If
@@ -175,7 +185,7 @@ Public Class CSystemHIRLO
                 If aClose(nRecNum - 1) > aOpen(nRecNum - 1) Then
                     ' A sell needs this bearish reversal close to be below the prior one.
                     If fOldLow > fCurrentLOW Then
-                        oSignals.AddSignalToPlot(enuSignals.SellSignal, nRecNum, aClose(nRecNum), enuPCDChartZone.None)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRecNum, aClose(nRecNum), enuPCDChartZone.enuChartZoneNone)
                     End If
                 End If
             End If

@@ -8,6 +8,16 @@ Option Explicit On
 Public Class CDevelopingMoneyZone
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Developing Money Zone", "DMZ", "The money zone recomputed on every bar over the period so far, or over the lookback when it is set.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(4, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 0, 0})
+        InitializeDisplaySettings(2, New String() {"Zone Low", "Zone High"})
+    End Sub
+
 #Region "GetEntryFilterData"
     '-------------------------------------------------------------------
     '   GetEntryFilterData
@@ -54,7 +64,7 @@ Public Class CDevelopingMoneyZone
             ' Intraday and finer periodicities take the lookback from parameter 3. All others take
             ' it from parameter 2. Plot and the other developing indicators choose it the same
             ' way.
-            If oDP.Periodicity <= ZenveLor.enuDataPeriodicity.Intraday Then
+            If oDP.Periodicity <= ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 nAvgRange = CInt(ParameterValue(3))
             Else
                 nAvgRange = CInt(ParameterValue(2))
@@ -65,7 +75,7 @@ Public Class CDevelopingMoneyZone
             For nRec = 1 To nLastRec
                 ' Determine the range in the price history over which the Money Zone is averaged
                 oIndicators.indDetermineMoneyZoneRecordRange(CType(oDP, ZenveLor.COTDPBase), nAvgRange, _
-                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.LastSignal, ZenveLor.enuMoneyZoneHistorical.Average), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
+                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.enuCurrent, ZenveLor.enuMoneyZoneHistorical.enuAll), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
                                         nStartIndex, nEndRec)
 
                 ' Make sure start index and end record are valid for the current security
@@ -83,7 +93,7 @@ Public Class CDevelopingMoneyZone
                 Else
                     ' Only bars finer than daily whose time stamp is exactly midnight carry the
                     ' previous zone forward. Every other bar without a valid range stays at 0.
-                    If oDP.Periodicity < ZenveLor.enuDataPeriodicity.Day Then
+                    If oDP.Periodicity < ZenveLor.enuPeriodicity.enuPeriodDaily Then
                         If oDP.Date(nRec).TimeOfDay.TotalMilliseconds = 0 Then
                             afLongIndicator(nRec) = fZoneMin
                             afShortIndicator(nRec) = fZoneMax

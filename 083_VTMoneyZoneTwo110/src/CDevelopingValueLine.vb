@@ -8,6 +8,16 @@ Option Explicit On
 Public Class CDevelopingValueLine
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Developing Value Line", "DVL", "The value line recomputed on every bar over the period so far, or over the lookback when it is set.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(4, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 0, 0})
+        InitializeDisplaySettings(1, New String() {"Value Line"})
+    End Sub
+
 #Region "GetEntryFilterData"
     '-------------------------------------------------------------------
     '   GetEntryFilterData
@@ -52,7 +62,7 @@ Public Class CDevelopingValueLine
 
             ' Parameter 3 is the intraday lookback and parameter 2 is used for every other
             ' periodicity, matching the other developing indicators.
-            If oDP.Periodicity <= ZenveLor.enuDataPeriodicity.Intraday Then
+            If oDP.Periodicity <= ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 nAvgRange = CInt(ParameterValue(3))
             Else
                 nAvgRange = CInt(ParameterValue(2))
@@ -63,7 +73,7 @@ Public Class CDevelopingValueLine
             For nRec = 1 To nLastRec
                 ' Determine the range in the price history over which the Money Zone is averaged
                 oIndicators.indDetermineMoneyZoneRecordRange(CType(oDP, ZenveLor.COTDPBase), nAvgRange, _
-                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.LastSignal, ZenveLor.enuMoneyZoneHistorical.Average), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
+                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.enuCurrent, ZenveLor.enuMoneyZoneHistorical.enuAll), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
                                         nStartIndex, nEndRec)
 
                 ' Make sure start index and end record are valid for the current security
@@ -80,7 +90,7 @@ Public Class CDevelopingValueLine
                 Else
                     ' Only bars finer than daily stamped exactly at midnight repeat the previous
                     ' value. Other bars without a valid range stay at 0.
-                    If oDP.Periodicity < ZenveLor.enuDataPeriodicity.Day Then
+                    If oDP.Periodicity < ZenveLor.enuPeriodicity.enuPeriodDaily Then
                         If oDP.Date(nRec).TimeOfDay.TotalMilliseconds = 0 Then
                             afLongIndicator(nRec) = fValue
                             afShortIndicator(nRec) = fValue

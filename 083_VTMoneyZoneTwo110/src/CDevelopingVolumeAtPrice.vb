@@ -8,6 +8,16 @@ Option Explicit On
 Public Class CDevelopingVolumeAtPrice
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Developing Volume At Price", "DVAP", "The price that traded the most volume, recomputed on every bar over the period so far, with its volume profile.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(4, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 0, 0})
+        InitializeDisplaySettings(2, New String() {"Volume at Price", "Volume Profile"})
+    End Sub
+
 #Region "GetEntryFilterData"
     '-------------------------------------------------------------------
     '   GetEntryFilterData
@@ -55,7 +65,7 @@ Public Class CDevelopingVolumeAtPrice
             End If
 
             ' Determine length (i.e. number of bars) the Money Zone calculation is based on
-            If oDP.Periodicity <= ZenveLor.enuDataPeriodicity.Intraday Then
+            If oDP.Periodicity <= ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 nAvgRange = CInt(ParameterValue(3))
             Else
                 nAvgRange = CInt(ParameterValue(2))
@@ -66,7 +76,7 @@ Public Class CDevelopingVolumeAtPrice
             For nRec = 1 To nLastRec
                 ' Determine Money Zone start and end record based on length value
                 oIndicators.indDetermineMoneyZoneRecordRange(CType(oDP, ZenveLor.COTDPBase), nAvgRange, _
-                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.LastSignal, ZenveLor.enuMoneyZoneHistorical.Average), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
+                                        CType(IIf(nAvgRange = 0, ZenveLor.enuMoneyZoneHistorical.enuCurrent, ZenveLor.enuMoneyZoneHistorical.enuAll), ZenveLor.enuMoneyZoneHistorical), nRec + 1, _
                                         nStartIndex, nEndRec)
 
                 ' Validate Money Zone start and end record indexes
@@ -82,7 +92,7 @@ Public Class CDevelopingVolumeAtPrice
                             afShortIndicator(nRec) = fZoneVolume
                         End If
                     Else
-                        If oDP.Periodicity < ZenveLor.enuDataPeriodicity.Day Then
+                        If oDP.Periodicity < ZenveLor.enuPeriodicity.enuPeriodDaily Then
                             If oDP.Date(nRec).TimeOfDay.TotalMilliseconds = 0 Then
                                 afLongIndicator(nRec) = fZoneVolume
                                 afShortIndicator(nRec) = fZoneVolume
@@ -127,7 +137,7 @@ Public Class CDevelopingVolumeAtPrice
             ' Determine input parameter values used to calculate the developing volume at price
             fSize = CSng(ParameterValue(0))
             anUnit = CType(ParameterValue(1), ZenveLor.enuMoneyZoneUnit)
-            If oDP.Periodicity <= ZenveLor.enuDataPeriodicity.Intraday Then
+            If oDP.Periodicity <= ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 nLength = CInt(ParameterValue(3))
             Else
                 nLength = CInt(ParameterValue(2))
@@ -145,7 +155,7 @@ Public Class CDevelopingVolumeAtPrice
             ' The profile is drawn only when GetEntryFilterData returned True, so non-time-based
             ' periods draw neither the line nor the profile.
             modCommon.PlotVolumeProfile(oDP, oPlot, oIndicators, fSize, anUnit, nLength, 1, ArrLineColor(1), _
-                                  ArrLineStyle(1), ArrLineWidth(1), True, ZenveLor.enuMoneyZoneBoundaries.DevelopingMoneyZone)
+                                  ArrLineStyle(1), ArrLineWidth(1), True, ZenveLor.enuMoneyZoneBoundaries.enuDefault)
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sHeader)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHeader, False)
         End Try

@@ -10,6 +10,16 @@ Imports ZenveLor
 Public Class CMZFixedLossStop
     Inherits CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Fixed Loss", "MZFixedLoss", "Loss stop a cushion of ATRs beyond the money zone of the entry bar: below the zone low for longs, above the zone high for shorts.")
+        InitializeParameters(7, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Cushion (ATRs)", "ATR Periods", "Boundary"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 1, 14, enuMoneyZoneBoundaries.enuDefault})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
+
     ''' <summary>
     ''' If any guard below returns early, tExitInfo is left as passed in. Otherwise the stop is
     ''' marked active, the loss level is set, and on a hit nExitBar is moved to the first bar that
@@ -40,7 +50,7 @@ Public Class CMZFixedLossStop
 
             ' Exit if the user enters a ZERO (0) for the stop 
             '   and uses ATR as the unit of measure.
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuATR Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -86,7 +96,7 @@ Public Class CMZFixedLossStop
                     If afPriceHighArray(i) <= tExitInfo.fCurrentLossLevel Then
                         ' LONGS liquidated on the close of this bar.
                         tExitInfo.nExitBar = i
-                        tExitInfo.nSigExit = enuStops.stpMZFixedLossStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit For
                     End If
                 Next
@@ -97,7 +107,7 @@ Public Class CMZFixedLossStop
                     ' close) is at or above the stop.
                     If afPriceLowArray(i) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = i
-                        tExitInfo.nSigExit = enuStops.stpMZFixedLossStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit For
                     End If
                 Next
@@ -151,7 +161,7 @@ Public Class CMZFixedLossStop
 
             ' Exit if the user enters a ZERO (0) for the stop 
             '   and uses ATR as the unit of measure.
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuATR Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -206,16 +216,16 @@ Public Class CMZFixedLossStop
                 ' Reports parameter 0 with a unit word; an unlisted unit gets no word.
                 Select Case mnUnit
 
-                    Case Is = enuPriceUnit.enuPoints
+                    Case Is = enuPriceUnit.enuPriceUnitPoints
                         sReturn = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " points."
 
-                    Case Is = enuPriceUnit.enuPercent
+                    Case Is = enuPriceUnit.enuPriceUnitPercent
                         sReturn = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " percent."
 
-                    Case Is = enuPriceUnit.enuATR
+                    Case Is = enuPriceUnit.enuPriceUnitATR
                         sReturn = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " ATR."
 
-                    Case Is = enuPriceUnit.enuPIP
+                    Case Is = enuPriceUnit.enuPriceUnitPip
                         sReturn = "Fixed Loss Stop with a stop of " & mafParamValue(0).ToString & " PIP."
 
                     Case Else

@@ -10,6 +10,16 @@ Imports ZenveLor
 Public Class CMZFixedProfitStop
     Inherits CStopBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Fixed Profit", "MZFixedProfit", "Profit target a cushion of ATRs short of the far side of the money zone of the entry bar.")
+        InitializeParameters(7, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Cushion (ATRs)", "ATR Periods", "Boundary"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, 1, 14, enuMoneyZoneBoundaries.enuDefault})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Target"})
+    End Sub
+
     ''' <summary>
     ''' If any guard below returns early, tExitInfo is left as passed in. Otherwise the stop is
     ''' marked active, the profit level is set, and on a hit nExitBar is moved to the first bar that
@@ -40,7 +50,7 @@ Public Class CMZFixedProfitStop
 
             ' Exit if the user enters a ZERO (0) for the stop 
             '   and uses ATR as the unit of measure.
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuATR Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -85,7 +95,7 @@ Public Class CMZFixedProfitStop
                     If afPriceLowArray(i) >= tExitInfo.fCurrentProfitLevel Then
                         ' LONGS liquidated on the close of this bar.
                         tExitInfo.nExitBar = i
-                        tExitInfo.nSigExit = enuStops.stpMZFixedLossStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                         Exit For
                     End If
                 Next
@@ -96,7 +106,7 @@ Public Class CMZFixedProfitStop
                     ' is at or below the target.
                     If afPriceHighArray(i) <= tExitInfo.fCurrentProfitLevel Then
                         tExitInfo.nExitBar = i
-                        tExitInfo.nSigExit = enuStops.stpMZFixedLossStop
+                        tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                         Exit For
                     End If
                 Next
@@ -150,7 +160,7 @@ Public Class CMZFixedProfitStop
 
             ' Exit if the user enters a ZERO (0) for the stop 
             '   and uses ATR as the unit of measure.
-            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuATR Then
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -205,16 +215,16 @@ Public Class CMZFixedProfitStop
                 ' Reports parameter 0 with a unit word; an unlisted unit gets none.
                 Select Case mnUnit
 
-                    Case Is = enuPriceUnit.enuPoints
+                    Case Is = enuPriceUnit.enuPriceUnitPoints
                         sReturn = "Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " points."
 
-                    Case Is = enuPriceUnit.enuPercent
+                    Case Is = enuPriceUnit.enuPriceUnitPercent
                         sReturn = "Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " percent."
 
-                    Case Is = enuPriceUnit.enuATR
+                    Case Is = enuPriceUnit.enuPriceUnitATR
                         sReturn = "Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " ATR."
 
-                    Case Is = enuPriceUnit.enuPIP
+                    Case Is = enuPriceUnit.enuPriceUnitPip
                         sReturn = "Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " PIP."
 
                     Case Else

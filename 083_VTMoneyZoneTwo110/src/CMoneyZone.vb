@@ -8,6 +8,16 @@ Option Explicit On
 Public Class CMoneyZone
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone", "MZ", "The money zone of each period between the chosen boundaries: the high and low of the price range that traded the most volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(6, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Boundary", "Number of Lines"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, enuMoneyZoneBoundaries.enuDefault, 10})
+        InitializeDisplaySettings(2, New String() {"Zone High", "Zone Low"})
+    End Sub
+
 #Region "GetEntryFilterData"
     '-------------------------------------------------------------------
     '   GetEntryFilterData

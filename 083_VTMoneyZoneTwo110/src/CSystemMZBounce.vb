@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CSystemMZBounce
     Inherits CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Bounce", "MZBounce", "Long when the price pulls back to the money zone high and bounces past the trigger; short when it rallies to the zone low and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(12, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Boundary", "Anchor Size (ATRs)", "Anchor Lookback", "ARM Level (ATRs)", "Cushion Size (ATRs)", "Trigger Distance (ATRs)", "Trigger Time", "ATR Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, enuMoneyZoneBoundaries.enuDefault, 1, 5, 0.5, 1, 0.5, 5, 14})
+        InitializeDisplaySettings(2, New String() {"Zone High", "Zone Low"})
+    End Sub
+
     ''' <summary>
     ''' Always reports 0 warm-up bars.
     ''' </summary>

@@ -8,6 +8,16 @@ Imports ZenveLor
 Public Class CSystemMZBreakout2
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Money Zone Breakout 2", "MZBreakout2", "Long when the price crosses the ARM above the money zone high and closes past the trigger before touching the cushion; short the same way below the zone low.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(12, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Boundary", "Anchor Size (ATRs)", "Anchor Lookback", "ARM Level (ATRs)", "Cushion Size (ATRs)", "Trigger Distance (ATRs)", "Trigger Time", "ATR Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, enuMoneyZoneBoundaries.enuDefault, 1, 5, 0.5, 1, 0.5, 5, 14})
+        InitializeDisplaySettings(2, New String() {"Zone High", "Zone Low"})
+    End Sub
+
     ''' <summary>
     ''' No warmup bars are requested. A caught exception also yields 0, the Integer default.
     ''' </summary>

@@ -7,6 +7,16 @@ Imports ZenveLor
 Public Class CVolumeAtPrice
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeDescription("Volume At Price", "VAP", "The price that traded the most volume in each period between the chosen boundaries, with the volume profile of the latest periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(6, New String() {"Size", "Unit", "Lookback EOD", "Lookback RT", "Boundary", "Number of Profiles"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement, 20, 2, enuMoneyZoneBoundaries.enuDefault, 1})
+        InitializeDisplaySettings(2, New String() {"Volume at Price", "Volume Profile"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Const sPROC_NAME As String = "ValidParameters"

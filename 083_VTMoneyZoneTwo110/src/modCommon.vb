@@ -22,8 +22,8 @@ Module modCommon
     ''' month.
     ''' </summary>
     Public Function BoundaryCrossed(ByVal adDate() As Date, ByVal nRec As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nBoundary As enuMoneyZoneBoundaries, ByVal nStartRec As Integer) As Boolean
-        If nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone Then
-            If nPeriodicity <= enuPeriodicity.pdHourly Then
+        If nBoundary = enuMoneyZoneBoundaries.enuDefault Then
+            If nPeriodicity <= enuPeriodicity.enuPeriodMinutes Then
                 Return (adDate(nRec).Hour < adDate(nRec - 1).Hour)
             Else
                 Return (adDate(nRec).Day < adDate(nRec - 1).Day)
@@ -31,15 +31,15 @@ Module modCommon
         End If
 
         Select Case nBoundary
-            Case enuMoneyZoneBoundaries.TimeboundaryCalendarWeek
+            Case enuMoneyZoneBoundaries.enuWeekly
                 ' A week boundary is any date change where the new bar is a Monday or the previous
                 ' bar is a Friday. Several bars on the same date never count as a boundary.
                 Return Not ((adDate(nRec).Date = adDate(nRec - 1).Date) OrElse (adDate(nRec).DayOfWeek <> DayOfWeek.Monday AndAlso adDate(nRec - 1).DayOfWeek <> DayOfWeek.Friday))               'Allow for Breaks in Data and Month Changes if not seen on Bar before
-            Case enuMoneyZoneBoundaries.TimeboundaryCalendarMonth
+            Case enuMoneyZoneBoundaries.enuMonthly
                 ' A drop in day-of-month marks a new month, so a gap of several missing days still
                 ' gives a boundary as long as the day number falls.
                 Return (adDate(nRec).Day < adDate(nRec - 1).Day)                                                'Allow for Breaks in Data and Week Changes if not seen on Bar before
-            Case enuMoneyZoneBoundaries.TimeboundaryQuarter
+            Case enuMoneyZoneBoundaries.enuQuartly
                 Dim bFirstQuarter As Boolean
                 Dim nQuarter As Integer
 
@@ -107,7 +107,7 @@ Module modCommon
         adDate = oDP.ArrDate()
 
         If bDeveloping Then
-            nLookbackFeeble = IIf(nLookback = 0, enuMoneyZoneHistorical.Developing, enuMoneyZoneHistorical.DevelopingLookback)
+            nLookbackFeeble = IIf(nLookback = 0, enuMoneyZoneHistorical.enuCurrent, enuMoneyZoneHistorical.enuAll)
             ' Developing mode walks back from the second-to-last bar to the start of the current
             ' period. It leaves nStartRec at that boundary and nNumRecsFeeble as the number of
             ' bars from there to the last bar.
@@ -310,13 +310,13 @@ Module modCommon
                 If bValidStartandEndRec Then
                     For nARMCount = 0 To anARMRec.Length - 1
                         If bLong Then
-                            oSignals.AddSignalToPlot(enuSignals.LongBuy, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.ChartZone1)
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.enuChartZonePricePlot)
                         Else
-                            oSignals.AddSignalToPlot(enuSignals.ShortBuy, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.ChartZone1)
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.enuChartZonePricePlot)
                         End If
                         If bPlot Then
-                            AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afCushionValue(nARMCount), afCushionPlotX, afCushionPlotY, anBox, anCushionCount, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nCushionLineCount, nLineColor, enuLineStyle.Centre, 1, nNumLevels)
-                            AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afTrigger(nARMCount), afTriggerPlotX, afTriggerPlotY, anTriggerBox, anTriggerCount, anTriggerStyleIndex, anTriggerColor, anTriggerType, anTriggerWidth, nTriggerLineCount, nLineColor, enuLineStyle.Solid, 1, nNumLevels)
+                            AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afCushionValue(nARMCount), afCushionPlotX, afCushionPlotY, anBox, anCushionCount, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nCushionLineCount, nLineColor, enuLineStyle.enuLineStyleDashDot, 1, nNumLevels)
+                            AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afTrigger(nARMCount), afTriggerPlotX, afTriggerPlotY, anTriggerBox, anTriggerCount, anTriggerStyleIndex, anTriggerColor, anTriggerType, anTriggerWidth, nTriggerLineCount, nLineColor, enuLineStyle.enuLineStyleSolid, 1, nNumLevels)
                         End If
                     Next
                 End If
@@ -324,7 +324,7 @@ Module modCommon
                 If bPlot Then
                     ' The ARM line starts one bar before the run so it joins the previous segment.
                     ' It uses fARMValue as last set by TestMoneyZoneLevel.
-                    AddPlotLine(nStartRec - 1, nEndRec, fARMValue, afPlotX, afPlotY, anBox, anNumPoints, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nLine, nLineColor, enuLineStyle.Centre, 1, nNumLevels)
+                    AddPlotLine(nStartRec - 1, nEndRec, fARMValue, afPlotX, afPlotY, anBox, anNumPoints, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nLine, nLineColor, enuLineStyle.enuLineStyleDashDot, 1, nNumLevels)
                 End If
 
                 fMoneyZoneLevel = afMoneyZoneLevels(i)
@@ -339,20 +339,20 @@ Module modCommon
         If bValidStartandEndRec Then
             For nARMCount = 0 To anARMRec.Length - 1
                 If bLong Then
-                    oSignals.AddSignalToPlot(enuSignals.LongBuy, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.ChartZone1)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.enuChartZonePricePlot)
                 Else
-                    oSignals.AddSignalToPlot(enuSignals.ShortBuy, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.ChartZone1)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, anSignalRec(nARMCount), oDP.Close(anSignalRec(nARMCount)), enuPCDChartZone.enuChartZonePricePlot)
                 End If
 
                 If bPlot Then
-                    AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afCushionValue(nARMCount), afCushionPlotX, afCushionPlotY, anBox, anCushionCount, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nCushionLineCount, nLineColor, enuLineStyle.Centre, 1, nNumLevels)
-                    AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afTrigger(nARMCount), afTriggerPlotX, afTriggerPlotY, anTriggerBox, anTriggerCount, anTriggerStyleIndex, anTriggerColor, anTriggerType, anTriggerWidth, nTriggerLineCount, nLineColor, enuLineStyle.Solid, 1, nNumLevels)
+                    AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afCushionValue(nARMCount), afCushionPlotX, afCushionPlotY, anBox, anCushionCount, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nCushionLineCount, nLineColor, enuLineStyle.enuLineStyleDashDot, 1, nNumLevels)
+                    AddPlotLine(anARMRec(nARMCount), anSignalRec(nARMCount), afTrigger(nARMCount), afTriggerPlotX, afTriggerPlotY, anTriggerBox, anTriggerCount, anTriggerStyleIndex, anTriggerColor, anTriggerType, anTriggerWidth, nTriggerLineCount, nLineColor, enuLineStyle.enuLineStyleSolid, 1, nNumLevels)
                 End If
             Next
         End If
 
         If bPlot Then
-            AddPlotLine(nStartRec - 1, nEndRec, fARMValue, afPlotX, afPlotY, anBox, anNumPoints, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nLine, nLineColor, enuLineStyle.Centre, 1, nNumLevels)
+            AddPlotLine(nStartRec - 1, nEndRec, fARMValue, afPlotX, afPlotY, anBox, anNumPoints, anStyleIndex, anLineColor, anLineStyle, anLineWidth, nLine, nLineColor, enuLineStyle.enuLineStyleDashDot, 1, nNumLevels)
             oPlot.PlotPriceMultiPolyLine(afPlotX, afPlotY, anBox, anNumPoints, anStyleIndex, nLine, anLineColor, anLineStyle, anLineWidth)
             If nCushionLineCount > 0 Then
                 oPlot.PlotPriceMultiPolyLine(afCushionPlotX, afCushionPlotY, anBox, anCushionCount, anStyleIndex, nCushionLineCount, anLineColor, anLineStyle, anLineWidth)
@@ -580,8 +580,8 @@ Module modCommon
         For nLoop2 = nOrderEntryRec To oDp.NumRec - 1
             If BoundaryCrossed(adDate, nLoop2, nPeriodicity, nBoundary, nOrderEntryRec) Then
                 Select Case nBoundary
-                    Case enuMoneyZoneBoundaries.TimeboundaryNone
-                        If nPeriodicity <= enuPeriodicity.pdHourly Then
+                    Case enuMoneyZoneBoundaries.enuDefault
+                        If nPeriodicity <= enuPeriodicity.enuPeriodMinutes Then
                             dtTemp = adDate(nLoop2).AddDays(-1)
                             ' Steps back one day at a time until the date is before the entry
                             ' bar's date. The time of day comes from the boundary bar.
@@ -598,32 +598,32 @@ Module modCommon
                             Do Until dtTemp.Day >= 10 OrElse dtTemp.Day = 1
                                 dtTemp = dtTemp.AddDays(-1)
                             Loop
-                            dtTemp = oDp.TradePeriod(enuPeriodicity.pdMonthly, 1).MakeTradeDate(dtTemp)
+                            dtTemp = oDp.TradePeriod(enuPeriodicity.enuPeriodMonthly, 1).MakeTradeDate(dtTemp)
                             nStopStartRec = oDp.FindRecordByDate(dtTemp)
                             nStopEndRec = nLoop2 - 1
                         End If
 
-                    Case enuMoneyZoneBoundaries.TimeboundaryCalendarMonth
+                    Case enuMoneyZoneBoundaries.enuMonthly
                         dtTemp = CType(adDate(nLoop2).AddMonths(-1), Date)
                         Do Until dtTemp.Day >= 10 OrElse dtTemp.Day = 1
                             dtTemp = dtTemp.AddDays(-1)
                         Loop
-                        dtTemp = oDp.TradePeriod(enuPeriodicity.pdMonthly, 1).MakeTradeDate(dtTemp)
+                        dtTemp = oDp.TradePeriod(enuPeriodicity.enuPeriodMonthly, 1).MakeTradeDate(dtTemp)
                         nStopStartRec = oDp.FindRecordByDate(dtTemp)
                         nStopEndRec = nLoop2 - 1
 
-                    Case enuMoneyZoneBoundaries.TimeboundaryQuarter
+                    Case enuMoneyZoneBoundaries.enuQuartly
                         ' A quarter boundary reaches back six months, then snaps the day the same
                         ' way as the month case.
                         dtTemp = CType(adDate(nLoop2).AddMonths(-6), Date)
                         Do Until dtTemp.Day >= 10 OrElse dtTemp.Day = 1
                             dtTemp = dtTemp.AddDays(-1)
                         Loop
-                        dtTemp = oDp.TradePeriod(enuPeriodicity.pdMonthly, 1).MakeTradeDate(dtTemp)
+                        dtTemp = oDp.TradePeriod(enuPeriodicity.enuPeriodMonthly, 1).MakeTradeDate(dtTemp)
                         nStopStartRec = oDp.FindRecordByDate(dtTemp)
                         nStopEndRec = nLoop2 - 1
 
-                    Case enuMoneyZoneBoundaries.TimeboundaryCalendarWeek
+                    Case enuMoneyZoneBoundaries.enuWeekly
                         ' Looks back up to 7 bars for a Monday, or for a Tuesday that follows a
                         ' Friday. The boundary must be at least 8 bars in, because the test reads
                         ' nLoop2 - nloop - 1.
@@ -710,7 +710,7 @@ Module modCommon
         ' Output arrays are already sized to NumRec before this check, so callers get zero-filled
         ' arrays when it returns False.
         If oDP.Period.TimeBased = False Then Return (False)
-        If oDP.Periodicity <= enuPeriodicity.pdHourly Then
+        If oDP.Periodicity <= enuPeriodicity.enuPeriodMinutes Then
             nLocalLookback = afParams(3)
         Else
             nLocalLookback = afParams(2)
@@ -720,7 +720,7 @@ Module modCommon
         nEndRecs = oDP.NumRec - 1
 
         If bMZ2 = False Then
-            nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone
+            nBoundary = enuMoneyZoneBoundaries.enuDefault
         Else
             nBoundary = afParams(4)
         End If
@@ -743,7 +743,7 @@ Module modCommon
             ' nStartRec must be at least 1.
             If BoundaryCrossed(adDate, nCurRec, oDP.Periodicity, nBoundary, IIf(nMaxEndRec > nStartRec, nMaxEndRec + 1, nStartRec)) Then
 
-                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.Historical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
+                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.enuHistorical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
                 If nMaxStartRec <= nMaxEndRec AndAlso nMaxStartRec >= 0 AndAlso nMaxEndRec >= 0 Then
                     If bPlot Then
                         ' The segment for the period just ended is drawn with the values computed
@@ -825,7 +825,7 @@ Module modCommon
         ReDim afHighTPO(nEndRecs)
         ReDim afLongIndicator(nEndRecs)
         ReDim afShortIndicator(nEndRecs)
-        If oDP.Periodicity <= enuPeriodicity.pdHourly Then
+        If oDP.Periodicity <= enuPeriodicity.enuPeriodMinutes Then
             nLocalLookback = afParam(3)
         Else
             nLocalLookback = afParam(2)
@@ -833,7 +833,7 @@ Module modCommon
 
         Dim nBoundary As enuMoneyZoneBoundaries
         If bMZ2 = False Then
-            nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone
+            nBoundary = enuMoneyZoneBoundaries.enuDefault
         Else
             nBoundary = afParam(4)
         End If
@@ -841,7 +841,7 @@ Module modCommon
 
         For nCurRec = 1 To nEndRecs
             If BoundaryCrossed(adDate, nCurRec, oDP.Periodicity, nBoundary, IIf(nNumRecs > 1, nNumRecs + 1, 1)) Then
-                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.Historical, nCurRec + 1, nBoundary, nEnd, nStart)
+                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.enuHistorical, nCurRec + 1, nBoundary, nEnd, nStart)
 
                 If nEnd <= nStart AndAlso nEnd >= 0 AndAlso nStart >= 0 Then
                     If bPlot Then
@@ -918,7 +918,7 @@ Module modCommon
         ReDim afLongIndicator(nEndRecs)
         ReDim afShortIndicator(nEndRecs)
 
-        If oDP.Periodicity <= enuPeriodicity.pdHourly Then
+        If oDP.Periodicity <= enuPeriodicity.enuPeriodMinutes Then
             nLocalLookback = afParam(3)
         Else
             nLocalLookback = afParam(2)
@@ -926,7 +926,7 @@ Module modCommon
 
         Dim nBoundary As enuMoneyZoneBoundaries
         If bMZ2 = False Then
-            nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone
+            nBoundary = enuMoneyZoneBoundaries.enuDefault
         Else
             nBoundary = afParam(4)
         End If
@@ -934,7 +934,7 @@ Module modCommon
 
         For nCurRec = 1 To nEndRecs
             If BoundaryCrossed(adDate, nCurRec, oDP.Periodicity, nBoundary, IIf(nNumRecs > 1, nNumRecs + 1, 1)) Then
-                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.Historical, nCurRec + 1, nBoundary, nStart, nEnd)
+                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.enuHistorical, nCurRec + 1, nBoundary, nStart, nEnd)
 
                 If nStart <= nEnd AndAlso nStart >= 0 AndAlso nEnd >= 0 Then
                     If bPlot Then
@@ -1025,7 +1025,7 @@ Module modCommon
         ReDim afHighTPO(nEndRec)
         ReDim afLongIndicator(nEndRec)
         ReDim afShortIndicator(nEndRec)
-        If oDP.Periodicity <= enuPeriodicity.pdHourly Then
+        If oDP.Periodicity <= enuPeriodicity.enuPeriodMinutes Then
             nLocalLookback = afParam(3)
         Else
             nLocalLookback = afParam(2)
@@ -1033,7 +1033,7 @@ Module modCommon
 
         Dim nBoundary As enuMoneyZoneBoundaries
         If bMZ2 = False Then
-            nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone
+            nBoundary = enuMoneyZoneBoundaries.enuDefault
         Else
             nBoundary = afParam(4)
         End If
@@ -1046,7 +1046,7 @@ Module modCommon
             afShortIndicator(nCurRec) = fLowerValue
 
             If BoundaryCrossed(adDate, nCurRec, oDP.Periodicity, nBoundary, IIf(nStart > 1, nStart + 1, 1)) Then
-                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.Historical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
+                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.enuHistorical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
 
                 If nMaxStartRec <= nMaxEndRec AndAlso nMaxStartRec >= 0 AndAlso nMaxEndRec >= 0 Then
                     If bPlot Then
@@ -1186,7 +1186,7 @@ Module modCommon
         ReDim afLowTPO(nEndRec)
         ReDim afLongIndicator(nEndRec)
         ReDim afShortIndicator(nEndRec)
-        If oDP.Periodicity <= enuPeriodicity.pdHourly Then
+        If oDP.Periodicity <= enuPeriodicity.enuPeriodMinutes Then
             nLocalLookback = afParam(3)
         Else
             nLocalLookback = afParam(2)
@@ -1194,7 +1194,7 @@ Module modCommon
 
         Dim nBoundary As enuMoneyZoneBoundaries
         If bMZ2 = False Then
-            nBoundary = enuMoneyZoneBoundaries.TimeboundaryNone
+            nBoundary = enuMoneyZoneBoundaries.enuDefault
         Else
             nBoundary = afParam(4)
         End If
@@ -1204,7 +1204,7 @@ Module modCommon
             afLongIndicator(nCurRec) = fUpperValue
             afShortIndicator(nCurRec) = fLowerValue
             If BoundaryCrossed(adDate, nCurRec, oDP.Periodicity, nBoundary, IIf(nStart > 1, nStart + 1, 1)) Then
-                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.Historical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
+                oIndicators.indDetermineMoneyZoneRecordRange2(oDP, nLocalLookback, enuMoneyZoneHistorical.enuHistorical, nCurRec + 1, nBoundary, nMaxStartRec, nMaxEndRec)
 
                 If nMaxStartRec <= nMaxEndRec AndAlso nMaxStartRec >= 0 AndAlso nMaxEndRec >= 0 Then
                     If bPlot Then
