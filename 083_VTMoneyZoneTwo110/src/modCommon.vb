@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ZenveLor
 
-Module modCommon
+Public Module modCommon
 #Region " Constant Values: "
 
     ''' <summary>
@@ -656,7 +656,7 @@ Module modCommon
     ''' the high value goes into afLongIndicator and the low value into afShortIndicator, and both
     ''' are carried forward between boundaries.
     ''' </summary>
-    Friend Function RunMZIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByVal nOrderEntryRec As Integer, ByVal bForStop As Boolean,
+    Public Function RunMZIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByVal nOrderEntryRec As Integer, ByVal bForStop As Boolean,
                                ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParams() As Single, ByVal alLineColor() As Integer,
                                ByVal anLineStyle() As enuLineStyle, ByVal anLineWidth() As Short, ByVal bMZ2 As Boolean) As Boolean
         Dim adDate() As Date
@@ -792,7 +792,7 @@ Module modCommon
     ''' Same loop as RunMZIndicator, but a single value from indMoneyZoneVolumeData feeds both
     ''' outputs, and the plot keeps up to 1000 segments.
     ''' </summary>
-    Friend Function RunVolumeAtPriceIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
+    Public Function RunVolumeAtPriceIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
                                              ByVal alLineColor() As Integer, ByVal anLineStyle() As enuLineStyle, ByVal anLineWidth() As Short, ByVal bMZ2 As Boolean) As Boolean
 
         Dim adDate() As Date
@@ -881,7 +881,7 @@ Module modCommon
     ''' Same loop as RunMZIndicator, but the middle value from indMoneyZoneData feeds both outputs.
     ''' The plotted line count is the last entry of afParam.
     ''' </summary>
-    Friend Function RunValueLineIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
+    Public Function RunValueLineIndicator(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
                                           ByVal alLineColorParam() As Integer, ByVal anLineStyleParam() As enuLineStyle, ByVal anLineWidthParam() As Short, ByVal bMZ2 As Boolean) As Boolean
 
         Dim adDate() As Date
@@ -975,7 +975,7 @@ Module modCommon
     ''' monitored level lives, 7 the cushion factor, 8 the minimum levels for confluence, and 9 the
     ''' boundaries a confluence level lives without a touch.
     ''' </summary>
-    Friend Function RunVolumeAtPriceConfluence(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
+    Public Function RunVolumeAtPriceConfluence(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
                                           ByVal alLineColor() As Integer, ByVal anLineStyle() As enuLineStyle, ByVal anLineWidth() As Short, ByVal bMZ2 As Boolean) As Boolean
         Dim adDate() As Date
         Dim aWV() As Single
@@ -1134,7 +1134,7 @@ Module modCommon
     ''' Same structure as RunVolumeAtPriceConfluence, but the middle value from indMoneyZoneData is
     ''' the level monitored for confluence.
     ''' </summary>
-    Friend Function RunValueLineConfluence(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
+    Public Function RunValueLineConfluence(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal bPlot As Boolean, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean, ByVal afParam() As Single,
                                          ByVal alLineColorParam() As Integer, ByVal anLineStyleParam() As enuLineStyle, ByVal anLineWidthParam() As Short, ByVal bMZ2 As Boolean) As Boolean
         Dim adDate() As Date
         Dim aWV() As Single

@@ -1,0 +1,10 @@
+Option Strict On
+Option Explicit On
+
+''' <summary>
+''' Money Zone 1's name for Money Zone 2's indicator, which computes the same without a boundary
+''' setting.
+''' </summary>
+Public Class CDevelopingMoneyZone
+    Inherits VTMoneyZoneTwo110.CDevelopingMoneyZone
+End Class
