@@ -118,7 +118,12 @@ Namespace Global.System.Runtime.InteropServices
         Public Shared Sub DestroyStructure(ByVal ptr As IntPtr, ByVal structuretype As Type)
             Invoke("DestroyStructure", {GetType(IntPtr), GetType(Type)}, ptr, structuretype)
         End Sub
+        ''' <summary>
+        ''' Mono has no COM: every object is a managed one, with no COM reference to release, where
+        ''' the runtime's ReleaseComObject throws.
+        ''' </summary>
         Public Shared Function ReleaseComObject(ByVal o As Object) As Integer
+            If mbMono Then Return 0
             Return CInt(Invoke("ReleaseComObject", {GetType(Object)}, o))
         End Function
         Public Shared Function GetObjectForIUnknown(ByVal pUnk As IntPtr) As Object

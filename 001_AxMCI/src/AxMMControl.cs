@@ -1123,6 +1123,9 @@ namespace AxMCI
 		#endregion Event handling
 
 		#region EventMulticaster
+		// A repeat of AxMMControlEventMulticaster.cs, written against another form of the control's
+		// events and of the event objects (DmciEvents_*Event); the file's class is the one built.
+#if NESTED_EVENT_MULTICASTER
 		/// <summary>
 		/// This class hold the actual event delegates and handles the event propagation from client to control
 		/// </summary>
@@ -1423,6 +1426,7 @@ namespace AxMCI
 			}
 
 		}
+#endif
 		#endregion
 
 

@@ -19,15 +19,6 @@ Public Module modMain
 	Public Const NATIVEDATASOURCE As String = "Dalriza"
 
 	Public Const COMPRESSION_LOADDATA As Short = 1
-	Public Const ALLSTRATEGIES As String = "All Strategies"
-
-	''' <summary>
-	''' Per-power tables are named by appending the power's numeric value to this prefix, so a power
-	''' of 3 maps to PatternStats3.
-	''' </summary>
-	Public Const PAT_STATS_TABLE As String = "PatternStats"
-
-	Public Const INI_SECT_TASK_LIST As String = "To Do List"
 	Public Const INI_ITEM_DATE_LAST_TESTSYSTEMS As String = "LastTestSystems Date"
 	'************* Declare Global Object Variables *********************
 

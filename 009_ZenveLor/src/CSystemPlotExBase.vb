@@ -140,9 +140,9 @@ Public MustInherit Class CSystemPlotExBase
         Me.PlotPriceText(lRecord, fValue, sText)
     End Sub
 
-    Private ReadOnly Property PlotType() As enuPlotType Implements IOTSystemPlotEx.PlotType
+    Private ReadOnly Property IOTSystemPlotEx_PlotType() As enuPlotType Implements IOTSystemPlotEx.PlotType
         Get
-            PlotType = Me.PlotType
+            IOTSystemPlotEx_PlotType = Me.PlotType
         End Get
     End Property
 
@@ -229,6 +229,7 @@ Public MustInherit Class CSystemPlotExBase
     Public MustOverride Function NumGraphs() As Integer Implements IOTSystemPlotEx.NumGraphs
     Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity Implements IOTSystemPlotEx.Periodicity
     Public MustOverride Property PlotArea() As enuPCDChartZone Implements IOTSystemPlotEx.PlotArea
+    Public MustOverride ReadOnly Property PlotType() As enuPlotType
     ''' <summary>
     ''' Has no Implements clause; the interface reaches it through IOTSystemPlotEx_PlotPriceSignals.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Public Enum enuSymbolType
    enuSymbolTypeInvalid = -1
    ''' <summary>
-   ''' Stock is 1 and the rest follow up to 14, so no member is 0.
+   ''' Stock is 1 and the rest follow up to 24, so no member is 0.
    ''' </summary>
    enuSymbolTypeStock = 1
    enuSymbolTypeGroup
@@ -20,4 +20,18 @@ Public Enum enuSymbolType
    enuSymbolTypeForexBase
    enuSymbolTypeOptionableEquity
    enuSymbolTypeOptionableEquityV2
+   ''' <summary>
+   ''' Types that 017's symbol translation names beside the above (corporate and municipal
+   ''' bonds go through its Indexes table; the others keep their symbol).
+   ''' </summary>
+   enuCorp
+   enuMuni
+   enuO2
+   enuCurrency
+   enuCDS
+   enuDefinedPool
+   enuCommDT
+   enuCustomBasket
+   enuCollateral
+   enuCashEq
 End Enum

@@ -92,6 +92,14 @@ Public Class CInet
 	Private mbDisableDSLCertificate As Boolean
 	Private sslFailureCallback As RemoteCertificateValidationCallback
 
+	''' <summary>nTimeout: seconds a request may take; bEncoding: URL-encode the posted values.</summary>
+	Public Sub New(ByVal nTimeout As Integer, ByVal bEncoding As Boolean)
+		mnTimeout = nTimeout
+		mbEncoding = bEncoding
+		moCookies = New CookieContainer()
+		moResetEvent = New ManualResetEvent(False)
+	End Sub
+
 	Public Sub Dispose() Implements System.IDisposable.Dispose
 		Dim sMethod As String = String.Empty
 		Try

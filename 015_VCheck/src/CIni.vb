@@ -22,12 +22,18 @@ Partial Public Class CIni
 	Private Const DEFAULT_ITEM_VERSION As String = "Version"
 
 	''' <summary>
-	''' Declared Ansi, so text passes through the ANSI code page and characters outside it do
-	''' not round-trip. The API writes into the pre-filled buffer string.
+	''' kernel32's INI functions, through their stand-in (stubs/kernel32): text passes through the
+	''' ANSI code page, and the answer is written into the pre-filled buffer string.
 	''' </summary>
-	Private Declare Ansi Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-	Private Declare Ansi Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sNewValue As String, ByVal lpFileName As String) As Integer
-	Private Declare Ansi Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
+	Private Shared Function GPPS(ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+		Return Kernel32.PrivateProfile.GetPrivateProfileStringA(sSection, sItem, sDefault, lpReturnedString, nSize, lpFileName)
+	End Function
+	Private Shared Function WPPS(ByVal sSection As String, ByVal sItem As String, ByVal sNewValue As String, ByVal lpFileName As String) As Integer
+		Return Kernel32.PrivateProfile.WritePrivateProfileStringA(sSection, sItem, sNewValue, lpFileName)
+	End Function
+	Private Shared Function WritePrivateProfileSection(ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
+		Return Kernel32.PrivateProfile.WritePrivateProfileSectionA(lpAppName, lpString, lpFileName)
+	End Function
 
 	''' <summary>
 	''' Only mcolData is restored, under the key GetObjectData writes. The database fields keep
@@ -145,6 +151,8 @@ Retry:
 			' Dropping the last character removes the final name's terminating null, so Split
 			' yields no empty trailing name. Example: a buffer "A", null, "B", null, null with
 			' a return of 4 becomes "A", null, "B", which splits into "A" and "B".
+			' An empty or missing section returns 0 and gives an empty list.
+			If lRetVal > 0 Then
 			sBuffer = Microsoft.VisualBasic.Left(sBuffer, lRetVal - 1)
 			Dim sArray() As String = Split(sBuffer, vbNullChar)
 			For lTemp = 0 To sArray.GetLength(0) - 1
@@ -152,6 +160,7 @@ Retry:
 				' list compares names ignoring case.
 				oRet.Add(sArray(lTemp), LoadStringFromIni(sPath, sSection, sArray(lTemp), sDefault))
 			Next
+			End If
 
 			LoadSectionFromIni = oRet
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -415,7 +424,7 @@ retry:
 					moDB.Close()
 					moDB = Nothing
 				End If
-				moDBEngine = modGlobals.goDBEngine
+				moDBEngine = goDBEngine
 				moDB = moDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
 				moDB.Close()
 				moDB = Nothing
@@ -441,7 +450,7 @@ retry:
 	''' </summary>
 	Private Sub Init(ByVal sPath As String, ByVal sTable As String, ByVal sPassword As String, ByVal oDB As DAO.Database, ByVal oDBEngine As DAO.DBEngine)
 		If (oDBEngine Is Nothing) Then
-			moDBEngine = modGlobals.goDBEngine
+			moDBEngine = goDBEngine
 		Else
 			moDBEngine = oDBEngine
 		End If
@@ -2207,7 +2216,7 @@ retry:
 	Private msDatabasePath As String = ""
 	Private msTable As String = ""
 	Private msPassword As String = ""
-	Private moDBEngine As DAO.DBEngine = modGlobals.goDBEngine
+	Private moDBEngine As DAO.DBEngine = goDBEngine
 	Private moDB As DAO.Database = Nothing
 	Private mrsData As DAO.Recordset = Nothing
 

@@ -27,8 +27,8 @@ Partial Friend Class frmSendLog
 		' Script to run on the web servers
 		sASPFile = "/bin_Logging/vchecklog.asp"
 		
-		' Master web server location
-		sContent = "http://www.logserver.example"
+		' Master web server location; the product INI's [WEB] LogServer names another one
+		sContent = CIni.LoadStringFromIni(gsAppPath & "\" & gsProductINI, "WEB", "LogServer", "http://www.logserver.example")
 		
 		' Added NameValueCollection for POST params in cInetBase
 		' Now sends the data as a url encoded name value pair, rather than a string

@@ -285,6 +285,11 @@ Public Module modAppUtils
         Dim oData As Object
         Dim sCaption As String
 
+        Public Sub New(ByVal oData As Object, ByVal sCaption As String)
+            Me.oData = oData
+            Me.sCaption = sCaption
+        End Sub
+
         Public Overloads Overrides Function ToString() As String
             Dim sFullPath As String
 

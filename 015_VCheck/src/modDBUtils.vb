@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Globalization
 Imports System.Runtime.InteropServices
 
@@ -381,7 +381,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
         Dim sNativeStack As String = String.Empty
         Try
             DateFormatToUS = Format(Month(dDate), "00") & "/" & _
-                             Format(Day(dDate), "00") & "/" & _
+                             Format(Microsoft.VisualBasic.Day(dDate), "00") & "/" & _
                              Format(Year(dDate), "0000") & " " & _
                              Format(Hour(dDate), "00") & ":" & _
                              Format(Minute(dDate), "00") & ":" & _
@@ -427,7 +427,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
         Dim sNativeStack As String = String.Empty
         Try
             DateFormatToUSFull = Format(Month(dDate), "00") & "/" & _
-                             Format(Day(dDate), "00") & "/" & _
+                             Format(Microsoft.VisualBasic.Day(dDate), "00") & "/" & _
                              Format(Year(dDate), "0000") & " " & _
                              Format(Hour(dDate), "00") & ":" & _
                              Format(Minute(dDate), "00") & ":" & _

@@ -15,7 +15,6 @@ Public Module modMain
 
     Public gbAutoTesting As Boolean = False
 
-    Public gnInternetTimeout As Integer = 10
 
     Public Enum enuMousePointers
         enuDefault = 0 ' Standard mouse pointer.

@@ -200,24 +200,24 @@ Public Class CVendorDB
                     ' column named by sVendorID.
                     sVendorSymbol = GetVendodrSymbol(mdtIndexes, sOTSymbol, sVendorID)
 
-                Case enuSymbolType.enuFuture
+                Case enuSymbolType.enuSymbolTypeFuture
 
                     sVendorSymbol = GetVendorSymbol(mdtVendors, sOTSymbol, nVendorID, sVendorID, nSymbolType, sVendorBaseSymbol)
 
-                Case enuSymbolType.enuForex
+                Case enuSymbolType.enuSymbolTypeForex
                     sVendorSymbol = GetVendorSymbolForex(mdtVendors, sOTSymbol, nVendorID, sVendorID)
 
-                Case enuSymbolType.enuStock
+                Case enuSymbolType.enuSymbolTypeStock
                     sVendorSymbol = GetVendorSymbolStock(mdtVendors, sOTSymbol, nVendorID, sVendorID)
 
 
-                Case enuSymbolType.enuOption
+                Case enuSymbolType.enuSymbolTypeOption
                     sVendorSymbol = GetVendorSymbolOption(mdtVendors, sOTSymbol, nVendorID, sVendorID)
 
                 Case enuSymbolType.enuO2, _
                      enuSymbolType.enuCurrency, _
                      enuSymbolType.enuCDS, _
-                     enuSymbolType.enuIndex, _
+                     enuSymbolType.enuSymbolTypeIndex, _
                      enuSymbolType.enuDefinedPool, _
                      enuSymbolType.enuCommDT, _
                      enuSymbolType.enuCustomBasket, _
@@ -538,20 +538,20 @@ Public Class CVendorDB
 
                     sNirvSymbol = GetNirvSymbol(mdtIndexes, nVendorID, sVendorID, sVendorSymbol)
 
-                Case enuSymbolType.enuFuture
+                Case enuSymbolType.enuSymbolTypeFuture
 
                     sNirvSymbol = GetNirvSymbolFuture(mdtVendors, nVendorID, sVendorID, sVendorSymbol)
 
-                Case enuSymbolType.enuForex
+                Case enuSymbolType.enuSymbolTypeForex
                     ' With empty defaults, the contributor that is dropped is the vendor's default
                     ' and the contract that is dropped is "A0".
                     sNirvSymbol = NirvSymbol_Forex(nVendorID, sVendorID, sVendorSymbol, "", "")
 
 
-                Case enuSymbolType.enuStock
+                Case enuSymbolType.enuSymbolTypeStock
                     sNirvSymbol = NirvSymbol_Stock(nVendorID, sVendorID, sVendorSymbol)
 
-                Case enuSymbolType.enuOption
+                Case enuSymbolType.enuSymbolTypeOption
                     sNirvSymbol = sVendorSymbol
                 Case Else
                     sNirvSymbol = sVendorSymbol
@@ -669,7 +669,7 @@ Public Class CVendorDB
         'determine actual base
         GetDalrizaSpecificSymbolFromTranslation(nVendorId, _
                                        sVendor, _
-                                       enuSymbolType.enuFuture, _
+                                       enuSymbolType.enuSymbolTypeFuture, _
                                        sBase, _
                                        bSuccess)
 
@@ -819,7 +819,7 @@ Public Class CVendorDB
             ' In this direction, translation rows are keyed by the vendor pair with its separator,
             ' such as "EUR/USD". Without a row, the internal base is the two codes joined,
             ' "EURUSD".
-            GetDalrizaSpecificSymbolFromTranslation(nVendorID, sVBSymbol, enuSymbolType.enuForex, sCurrBase, bIsTranslated)
+            GetDalrizaSpecificSymbolFromTranslation(nVendorID, sVBSymbol, enuSymbolType.enuSymbolTypeForex, sCurrBase, bIsTranslated)
 
             If Not bIsTranslated Then
                 sCurrBase = sFirstCurr & sSecondCurr
@@ -1107,7 +1107,7 @@ Public Class CVendorDB
         ' In this direction, translation rows are keyed by the two codes with no separator, and a
         ' match replaces the whole pair text. Without a match the pair is joined with the vendor's
         ' currency separator.
-        GetVendorSpecificSymbolFromTranslation(nVendorID, sVendorId, sSearchTerm, enuSymbolType.enuForex, sSpotForwardRateCode, bIsTranslationInUse)
+        GetVendorSpecificSymbolFromTranslation(nVendorID, sVendorId, sSearchTerm, enuSymbolType.enuSymbolTypeForex, sSpotForwardRateCode, bIsTranslationInUse)
         If Not bIsTranslationInUse Then
             sSpotForwardRateCode = sFirstCurr & sCurrencySeparator & sSecondCurr
         End If

@@ -7,6 +7,12 @@ Option Explicit On
 ''' </summary>
 Public Class CSystemBOLC
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Bollinger Band Crossover", "BOLC", "Long when the low comes back above the lower Bollinger band after breaking it, short when the high comes back below the upper band.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Periods", "Deviations"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {20, 2})
+        InitializeDisplaySettings(3, New String() {"Average", "Upper Band", "Lower Band"})
+    End Sub
 
 
     ''' <summary>
@@ -158,11 +164,11 @@ Public Class CSystemBOLC
             ' first; when it fires, the short test is skipped for that bar and lUp stays armed.
             If lDown <> 0 AndAlso afLow(I) > afDest4(I) Then
                 ' Signals are placed at the moving-average value in chart zone 1.
-                Call oSignals.AddSignalToPlot(ZenveLor.enuSignals.nLong, I, afDest1(I), ZenveLor.enuPCDChartZone.PCD_ZONE1)
+                Call oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, I, afDest1(I), ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
                 lDown = 0
             Else
                 If lUp <> 0 AndAlso afHigh(I) < afDest3(I) Then
-                    Call oSignals.AddSignalToPlot(ZenveLor.enuSignals.nShort, I, afDest1(I), ZenveLor.enuPCDChartZone.PCD_ZONE1)
+                    Call oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, I, afDest1(I), ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
                     lUp = 0
                 End If
             End If

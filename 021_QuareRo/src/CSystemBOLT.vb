@@ -7,6 +7,12 @@ Option Explicit On
 ''' </summary>
 Public Class CSystemBOLT
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Bollinger Band Trend", "BOLT", "Once the ADX has risen above its level and turns down, enters in the direction of the EMA's slope when price touches the EMA, and exits at the band target or at a band, break-even, EMA or swing stop.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(4, New String() {"ADX Periods", "EMA Periods", "ADX Level", "Band Deviations"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 20, 30, 2})
+        InitializeDisplaySettings(4, New String() {"ADX", "EMA", "Upper Band", "Lower Band"})
+    End Sub
 
     ''' <summary>
     ''' Each value is a distinct bit, so several states live in one nFlags value and are tested with
@@ -148,7 +154,7 @@ Public Class CSystemBOLT
 
             lRec = GetStartIndex(afADX)
 
-            oPlot.PlotFullScaleCustom(1, fGuid, asADX, afADX, afADX, True, oPlot.Palette(ZenveLor.enuPCDPalette.PCD_ADX))
+            oPlot.PlotFullScaleCustom(1, fGuid, asADX, afADX, afADX, True, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lRec, lEndRec, afADX, manLineColor(0), manLineStyle(0), manLineWidth(0), afADX, afADX)
             oPlot.PlotPricePolyLine(anRec, afEMA, lEndRec + 1, manLineColor(1), manLineStyle(1), manLineWidth(1))
             oPlot.PlotPricePolyLine(anRec, afTmp2, lEndRec + 1, manLineColor(2), manLineStyle(2), manLineWidth(2))
@@ -193,7 +199,7 @@ Public Class CSystemBOLT
 
         Do While i <= nEndRec
 
-            sign = ZenveLor.enuSignals.nNone
+            sign = ZenveLor.enuSignals.enuSignalsNone
             'FLAGS
             If afADX(i) > fADXlev Then
                 nTurn_rec = i 'Toca nivel de ADX suficientemente fuerte.
@@ -250,9 +256,9 @@ Public Class CSystemBOLT
                                     nFlags = nFlags And Not enuFlag.nLooking
 
                                     If nDIRECTION > 0 Then
-                                        sign = ZenveLor.enuSignals.nLong 'DISPARA SIGNAL
+                                        sign = ZenveLor.enuSignals.enuSignalsLong 'DISPARA SIGNAL
                                     Else
-                                        sign = ZenveLor.enuSignals.nShort
+                                        sign = ZenveLor.enuSignals.enuSignalsShort
                                     End If
                                     nFlags = nFlags Or enuFlag.nIn_trade
 
@@ -361,7 +367,7 @@ Public Class CSystemBOLT
                         End If
 
                         If bExit Then
-                            sign = ZenveLor.enuSignals.nExit
+                            sign = ZenveLor.enuSignals.enuSignalsExit
 
                             ' With nDIRECTION at 0, the swing check below compares 0 > 0 and
                             ' changes nothing on the exit bar.
@@ -386,7 +392,7 @@ Public Class CSystemBOLT
 
             ' Only the last signal set on the bar is added, so an exit found on the entry bar
             ' replaces the entry.
-            If sign <> ZenveLor.enuSignals.nNone Then
+            If sign <> ZenveLor.enuSignals.enuSignalsNone Then
                 Call oSignals.AddSignal(sign, i)
             End If
 

@@ -9,6 +9,12 @@ Imports ZenveLor.modOTError
 ''' </summary>
 Public Class CSystemCCIC
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("CCI Crossover", "CCIC", "Signals when the commodity channel index crosses back through -100 or +100 after an armed crossing.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"CCI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(1, New String() {"CCI"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -137,7 +143,7 @@ Public Class CSystemCCIC
                                   afIndicatorLine, _
                                   afIndicatorLine, _
                                   True, _
-                                  oPlot.Palette(ZenveLor.enuPCDPalette.CREATE_CUSTOM))
+                                  oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
 
         'Plot Average
@@ -229,7 +235,7 @@ PROC_EXIT:
                 ' Inclusive test: a previous value exactly at fLevel1 counts as below it, so a
                 ' move from -100 to -99 is a crossing.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.SELL, lRec, fLevel1, ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lRec, fLevel1, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
                 lLastSig = C_LASTPEAK_TOP
                 bArmTop = False
@@ -243,7 +249,7 @@ PROC_EXIT:
                 ' BUY also sets bTopSig, so either signal blocks both signal branches on the next
                 ' bar.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.BUY, lRec, flevel2, ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lRec, flevel2, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
                 lLastSig = C_LASTPEAK_BOTTOM
                 bArmBottom = False

@@ -6,6 +6,12 @@ Option Explicit On
 ''' </summary>
 Public Class CSystemCCID
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("CCI Divergence", "CCID", "Signals where the close and the commodity channel index diverge at the index's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(3, New String() {"CCI Periods", "High Divergence Periods", "Low Divergence Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {20, 50, 50})
+        InitializeDisplaySettings(2, New String() {"CCI", "Divergence"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
@@ -105,7 +111,7 @@ Public Class CSystemCCID
             aszSeries(0) = ""
             afGuid(1) = fMin
             aszSeries(1) = ""
-            oPlot.PlotFullScaleCustom(2, afGuid, aszSeries, afCCI, afCCI, True, oPlot.Palette(ZenveLor.enuPCDPalette.PCD_ADX))
+            oPlot.PlotFullScaleCustom(2, afGuid, aszSeries, afCCI, afCCI, True, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afCCI, manLineColor(0), manLineStyle(0), manLineWidth(0), afCCI, afCCI)
             oPlot.PlotFullSignals(oSignals, afCCI, afCCI)
 

@@ -9,6 +9,12 @@ Imports ZenveLor.modOTError
 ''' </summary>
 Public Class CSystemCCIFP
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Commodity Channel Index Fibonacci Peak", "CCIFP", "Averages the commodity channel index of 8, 13 and 21 periods and signals its turns beyond minus and plus the level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"Level"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {100})
+        InitializeDisplaySettings(1, New String() {"CCI Average"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -192,7 +198,7 @@ Public Class CSystemCCIFP
                                   afAvg, _
                                   afAvg, _
                                   True, _
-                                  oPlot.Palette(ZenveLor.enuPCDPalette.CREATE_CUSTOM))
+                                  oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
         'Plot Average
         oPlot.PlotFullIndicator(lStartRec + lStartIndex, _
@@ -266,7 +272,7 @@ PROC_EXIT:
             ' side is armed instead.
             If (Not bBottomSig And bArmTop And fPrev < fLevel1 And afAvg(lLastSig) > fPrev) Then
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.SELL, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_TOP
                 bArmTop = False
                 bArmBottom = True
@@ -274,7 +280,7 @@ PROC_EXIT:
                 ' Sets bTopSig as the SELL branch does, so any signal blocks both signal branches
                 ' on the next bar.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.BUY, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_BOTTOM
                 bArmTop = True
                 bArmBottom = False

@@ -9,6 +9,12 @@ Imports ZenveLor.modOTError
 ''' </summary>
 Public Class CSystemCCIP
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Commodity Channel Index Peak", "CCIP", "Signals turns of the commodity channel index beyond -100 and +100.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"CCI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(1, New String() {"CCI"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -151,7 +157,7 @@ Public Class CSystemCCIP
                                   afIndicatorLine, _
                                   afIndicatorLine, _
                                   True, _
-                                  oPlot.Palette(ZenveLor.enuPCDPalette.CREATE_CUSTOM))
+                                  oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
 
         oPlot.PlotFullIndicator(lStartRec + lStartIndex, _
@@ -243,7 +249,7 @@ PROC_EXIT:
             'if top signal fired...
             If (lCond1 And bArmTop) Then
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.SELL, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_TOP
                 bArmTop = False
                 bArmBottom = True
@@ -251,7 +257,7 @@ PROC_EXIT:
                 ' Sets bBottomSig directly, and the block at the end clears it in this same pass,
                 ' so a BUY imposes no hold-off on the next bar.
                 bBottomSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.BUY, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.ZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_BOTTOM
                 bArmBottom = False
                 bArmTop = True

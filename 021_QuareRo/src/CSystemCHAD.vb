@@ -9,6 +9,12 @@ Imports ZenveLor.modOTError
 ''' </summary>
 Public Class CSystemCHAD
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Chaikin Oscillator Divergence", "CHAD", "Signals where the close and the Chaikin oscillator diverge at the oscillator's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(2, New String() {"High Divergence Periods", "Low Divergence Periods"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {50, 50})
+        InitializeDisplaySettings(2, New String() {"Chaikin Oscillator", "Divergence"})
+    End Sub
 
     ''' <summary>
     ''' Fixed at 32 regardless of afMaxParm; a caught exception leaves 0.
@@ -163,7 +169,7 @@ Public Class CSystemCHAD
                                   afIndicatorLine, _
                                   afIndicatorLine, _
                                   True, _
-                                  oPlot.Palette(ZenveLor.enuPCDPalette.CREATE_CUSTOM))
+                                  oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
         'Plot Average
         oPlot.PlotFullIndicator(lStartRec + lStartIndex, _

@@ -8,6 +8,11 @@ Imports ZenveLor
 Public Class CSystemCNHAM
 
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Harami Candle Pattern", "CNHAM", "Long on a bullish harami, short on a bearish harami.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
@@ -141,12 +146,12 @@ Public Class CSystemCNHAM
                 AndAlso fClose(lRec - 1) < CSng(IIf(fBody > 0, fOpen(lRec), fClose(lRec))) Then
                 ' Only one of the two branches can fire, so a bar gets at most one signal and buy
                 ' is checked first.
-                oSignals.AddSignal(enuSignals.BuySignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fAvgBodyPct > 0 _
                 AndAlso Math.Abs(fBody) < Math.Abs(fAvgBodyPct) / 8 _
                 AndAlso fOpen(lRec - 1) < CSng(IIf(fBody < 0, fClose(lRec), fOpen(lRec))) _
                 AndAlso fClose(lRec - 1) > CSng(IIf(fBody < 0, fOpen(lRec), fClose(lRec))) Then
-                oSignals.AddSignal(enuSignals.SellSignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
 
         Next lRec

@@ -8,6 +8,11 @@ Imports ZenveLor
 Public Class CSystemCNHMR
 
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Hammer/Hanging Man Candle Pattern", "CNHMR", "Long on a hammer after a fall, short on a hanging man after a rise.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(1, New String() {"Pattern"})
+    End Sub
 
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText

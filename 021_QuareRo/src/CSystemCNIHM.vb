@@ -8,6 +8,11 @@ Imports ZenveLor
 Public Class CSystemCNIHM
 
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Inverted Hammer Candle Pattern", "CNIHM", "Signals on an inverted hammer.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
@@ -138,7 +143,7 @@ Public Class CSystemCNIHM
                 AndAlso fUpTail < Math.Abs(fBody) / 2 _
                 AndAlso Math.Abs(fBody) < Math.Abs(fAvgBodyPct) / 2 _
                 AndAlso fClose(lRec - 1) > CSng(IIf(fBody > 0, fClose(lRec), fOpen(lRec))) Then
-                oSignals.AddSignal(enuSignals.BuySignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fAvgBodyPct > 0 _
                 AndAlso fUpBody > 3 * Math.Abs(fBody) _
                 AndAlso fUpTail < Math.Abs(fBody) / 2 _
@@ -146,7 +151,7 @@ Public Class CSystemCNIHM
                 AndAlso fClose(lRec - 1) < CSng(IIf(fBody < 0, fClose(lRec), fOpen(lRec))) Then
                 ' The sell branch repeats the body and tail limits. Only the previous-close
                 ' comparison is reversed.
-                oSignals.AddSignal(enuSignals.SellSignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
 
         Next lRec

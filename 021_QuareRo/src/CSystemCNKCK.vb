@@ -8,6 +8,11 @@ Imports ZenveLor
 Public Class CSystemCNKCK
 
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Kicking Candle Pattern", "CNKCK", "Long on a bullish kicking pattern, short on a bearish one.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
@@ -137,7 +142,7 @@ Public Class CSystemCNKCK
                 AndAlso fOpen(lRec) - fOpen(lRec - 1) > 0 _
                 AndAlso fLoBody < Math.Abs(fAvgBodyPct) _
                 AndAlso fLoTail < Math.Abs(fAvgBodyPct) Then
-                oSignals.AddSignal(enuSignals.BuySignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fAvgBodyPct > 0 _
                 AndAlso fBody < 0 _
                 AndAlso fLoBody < fAvgBodyPct _
@@ -148,7 +153,7 @@ Public Class CSystemCNKCK
                 ' Sell checks fLoBody and fLoTail against fAvgBodyPct without Math.Abs. That is
                 ' the same as |fAvgBodyPct| only because this branch requires it to be positive.
                 ' The open must be strictly below the previous open.
-                oSignals.AddSignal(enuSignals.SellSignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
 
         Next lRec

@@ -8,6 +8,11 @@ Imports ZenveLor
 Public Class CSystemCNMES
 
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Morning/Evening Star Candle Pattern", "CNMES", "Long on a morning star, short on an evening star.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
@@ -140,7 +145,7 @@ Public Class CSystemCNMES
                 AndAlso fClose(lRec - 2) > CSng(IIf(fAvgBodyPct > 0, fClose(lRec - 1), fOpen(lRec - 1))) _
                 AndAlso Math.Abs(fAvgBodyPct) < Math.Abs(fAvgGap) / 3 _
                 AndAlso fClose(lRec) > fClose(lRec - 2) + Math.Abs(fAvgGap) / 2 Then
-                oSignals.AddSignal(enuSignals.BuySignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fAvgGap > 0 _
                 AndAlso fBody < 0 _
                 AndAlso fClose(lRec - 2) < CSng(IIf(fAvgBodyPct < 0, fClose(lRec - 1), fOpen(lRec - 1))) _
@@ -148,7 +153,7 @@ Public Class CSystemCNMES
                 AndAlso fClose(lRec) < fClose(lRec - 2) - Math.Abs(fAvgGap) / 2 Then
                 ' The sell test mirrors the buy: the close must fall more than |fAvgGap| / 2 below
                 ' the close two bars back.
-                oSignals.AddSignal(enuSignals.SellSignal, lRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
 
         Next lRec

@@ -9,6 +9,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemCNPL
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Piercing Line/Dark Cloud Candle Pattern", "CNPL", "Long on a piercing line, short on a dark cloud cover.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim strError As String = String.Empty
@@ -104,7 +109,7 @@ Public Class CSystemCNPL
                 ' With an open of 10 and fRealBody1 of -2 that midpoint is 9, so the close must
                 ' fall strictly between 9 and 10. The upper wick must also be under 30% of the
                 ' current body.
-                Call oSignals.AddSignal(enuSignals.sigBuy, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             'Check for a Dark Cloud Cover Bearish Candle Pattern
             'fRealBody1 > 0 checks that the first candle is white
             'fRealBody0 < 0 checks that the second candle is dark
@@ -114,7 +119,7 @@ Public Class CSystemCNPL
                 ' This is the mirror case. With an open of 10 and fRealBody1 of 2 the midpoint is
                 ' 11, so the close must fall strictly between 10 and 11. The lower wick must be
                 ' under 30% of the body.
-                Call oSignals.AddSignal(enuSignals.sigSell, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
         Next lRec
     End Sub

@@ -9,6 +9,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemCNSSS
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Stick Sandwich/Side by Side White Lines Candle Pattern", "CNSSS", "Long on a stick sandwich, short on side by side white lines.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim strError As String = String.Empty
@@ -95,7 +100,7 @@ Public Class CSystemCNSSS
                 ' larger black body. Bodies of -2 and -1.6 allow a gap under 0.25. Requiring
                 ' afLow(lRec - 1) above afClose(lRec - 2) puts the whole white bar above the first
                 ' close.
-                Call oSignals.AddSignal(enuSignals.sigBuy, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
 
             ElseIf fRealBody0 > 0 AndAlso fRealBody1 > 0 AndAlso afClose(lRec - 2) > afClose(lRec - 1) AndAlso _
                     Math.Abs(afClose(lRec) - afClose(lRec - 1)) < CSng(IIf(fRealBody0 > fRealBody1, fRealBody0, fRealBody1)) / 5 AndAlso _
@@ -103,7 +108,7 @@ Public Class CSystemCNSSS
                 ' The last two closes may differ by less than one fifth of the larger white body.
                 ' Bodies of 1.0 and 1.5 allow under 0.3, and the size test also passes because 1.0
                 ' < 3.0 and 1.5 < 2.0.
-                Call oSignals.AddSignal(enuSignals.sigSell, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
         Next lRec
 

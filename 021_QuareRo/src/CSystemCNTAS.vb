@@ -8,6 +8,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemCNTAS
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Tasuki Candle Pattern", "CNTAS", "Long on an upside tasuki gap, short on a downside tasuki gap.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim strError As String = String.Empty
@@ -93,7 +98,7 @@ Public Class CSystemCNTAS
                 ' afHigh(lRec - 2) < afLow(lRec - 1) requires a gap. The open of the current bar
                 ' must lie strictly between the open and close of the white middle bar, and its
                 ' close must end below that bar's low.
-                Call oSignals.AddSignal(enuSignals.sigBuy, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
 
             ElseIf fRealBody2 < 0 And fRealBody1 < 0 And fRealBody0 > 0 And _
                     afLow(lRec - 2) > afHigh(lRec - 1) And _
@@ -102,7 +107,7 @@ Public Class CSystemCNTAS
 
                 ' This is the mirror case: a downward gap, an open inside the black middle body,
                 ' and a close above that bar's high.
-                Call oSignals.AddSignal(enuSignals.sigSell, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
         Next lRec
     End Sub

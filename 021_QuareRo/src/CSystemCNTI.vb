@@ -8,6 +8,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemCNTI
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Three Inside Candle Pattern", "CNTI", "Long on three inside up, short on three inside down.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim strError As String = String.Empty
@@ -91,7 +96,7 @@ Public Class CSystemCNTI
                 ' bottom, so these tests put the white second body strictly inside it. A first bar
                 ' of 12 to 10 and a second bar of 10.5 to 11.5 passes, while touching either edge
                 ' fails. The third close must then exceed 11.5.
-                Call oSignals.AddSignal(enuSignals.sigBuy, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fRealBody2 > 0 AndAlso fRealBody1 < 0 AndAlso fRealBody0 < 0 AndAlso _
                     afOpen(lRec - 2) < afClose(lRec - 1) AndAlso _
                     afClose(lRec - 2) > afOpen(lRec - 1) AndAlso _
@@ -99,7 +104,7 @@ Public Class CSystemCNTI
                 ' This is the mirror case. On a white first bar the open is the bottom of the
                 ' body, so the black second body must sit strictly inside it, and the third close
                 ' must fall below the second close.
-                Call oSignals.AddSignal(enuSignals.sigSell, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
         Next lRec
     End Sub

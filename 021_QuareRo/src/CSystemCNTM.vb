@@ -8,6 +8,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemCNTM
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Three Methods Candle Pattern", "CNTM", "Long on rising three methods, short on falling three methods.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim strError As String = String.Empty
@@ -90,7 +95,7 @@ Public Class CSystemCNTM
                     Math.Abs(fRealBody1) < fFirstDay / 2 AndAlso _
                     afClose(lRec - 1) < afClose(lRec - 3) AndAlso _
                     afClose(lRec) > afOpen(lRec - 1) Then
-                Call oSignals.AddSignal(enuSignals.sigBuy, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
             ElseIf fRealBody0 < 0 AndAlso fRealBody1 > 0 AndAlso fRealBody2 > 0 AndAlso _
                     fRealBody3 > 0 AndAlso fFirstDay < 0 AndAlso _
                     fRealBody3 < Math.Abs(fFirstDay) / 2 AndAlso _
@@ -100,7 +105,7 @@ Public Class CSystemCNTM
                     afClose(lRec) < afOpen(lRec - 1) Then
                 ' The first body is negative here, so its absolute value sets the cap. The run
                 ' must slope up, and the final black close must fall below afOpen(lRec - 1).
-                Call oSignals.AddSignal(enuSignals.sigSell, lRec)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             End If
 
         Next lRec

@@ -13,6 +13,11 @@ Imports System.Runtime.InteropServices
 '************************************************************
 Public Class CSystemCNTO
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Three Outside Candle Pattern", "CNTO", "Long on three outside up, short on three outside down.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '************************************************************
     ' CSystemCNTO.AdvisorText
@@ -138,7 +143,7 @@ Public Class CSystemCNTO
                     If (afPrice(lRec) > afPrice(lRec - 1)) Then
                         ' Buy and sell sit in exclusive branches, so each bar adds at most one
                         ' signal.
-                        oSignals.AddSignal(enuSignals.BuySignal, (lRec))
+                        oSignals.AddSignal(enuSignals.enuSignalsLong, (lRec))
                     End If ' returning bullish pattern 
                 End If ' engulfing bearish pattern
                 ' test for a bullish candle for a condition of a newly forming bullish pattern
@@ -151,7 +156,7 @@ Public Class CSystemCNTO
                     ' has price gone higher that previous bar open (lRec-1)
                     If (afPrice(lRec) < afPrice(lRec - 1)) Then
                         ' close > open of bar (lRec-1)
-                        oSignals.AddSignal(enuSignals.SellSignal, (lRec))
+                        oSignals.AddSignal(enuSignals.enuSignalsShort, (lRec))
                     End If ' returning bearish pattern 
                 End If ' engulfing bullish pattern
             End If ' bullish candle

@@ -13,6 +13,11 @@ Imports System.Runtime.InteropServices
 '************************************************************
 Public Class CSystemCNTSC
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Three White Soldiers/Black Crows Candle Pattern", "CNTSC", "Long on three white soldiers, short on three black crows.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     '************************************************************
     ' CSystemCNTSC.AdvisorText
@@ -135,7 +140,7 @@ Public Class CSystemCNTSC
                     If (aafOHLC(lRec) < afPrice(lRec - 1) AndAlso aafOHLC(lRec - 1) < afPrice(lRec - 2)) Then
                         ' The signal lands on the third bar, lRec, once the whole run is
                         ' confirmed.
-                        oSignals.AddSignal(enuSignals.BuySignal, (lRec))
+                        oSignals.AddSignal(enuSignals.enuSignalsLong, (lRec))
                     End If ' opens inside previous white candle bodies 
                 End If ' new window candles
             ElseIf fBody < 0.0# AndAlso fUpShadow < 0.0# AndAlso fLowShadow < 0.0# AndAlso fMidShadow1 < Abs(fBody) / 3.0! AndAlso fLowShadow3 < Abs(fUpShadow) / 3.0! AndAlso fHighShadow3 < Abs(fLowShadow) / 3.0! Then
@@ -146,7 +151,7 @@ Public Class CSystemCNTSC
                     ' previous close while opens and closes both fall.
                     If (aafOHLC(lRec) > afPrice(lRec - 1) AndAlso aafOHLC(lRec - 1) > afPrice(lRec - 2)) Then
                         ' The branches are exclusive, so each bar adds at most one signal.
-                        oSignals.AddSignal(enuSignals.SellSignal, (lRec))
+                        oSignals.AddSignal(enuSignals.enuSignalsShort, (lRec))
                     End If ' opens inside previous black candle bodies
                 End If ' new window black candles
             End If ' bullish candle

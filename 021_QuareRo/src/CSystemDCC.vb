@@ -18,6 +18,12 @@ Imports System.Runtime.InteropServices
 
 Public Class CSystemDCC
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Donchian Channel Crossover", "DCC", "Long when the low lifts off the lower Donchian band and the close clears it by the channel range over the factor; short when the high drops below the middle band and the close is that far below it.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"Periods", "Factor"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {20, 4})
+        InitializeDisplaySettings(2, New String() {"Middle Band", "Lower Band"})
+    End Sub
 
     '************************************************************
     ' CSystemDCC.indWarmupPeriod
@@ -117,11 +123,11 @@ Public Class CSystemDCC
             If (fDonchLow(nRec - 1) <= fLowerDonch(nRec - 1)) And (fDonchLow(nRec) > fLowerDonch(nRec)) And fClose(nRec) > fAbove Then
                 ' The low has just lifted off the lower band and the close clears fAbove. Because
                 ' of ElseIf, the buy wins if both tests hold on one bar.
-                oSignals.AddSignalToPlot(enuSignals.BuySignal, nRec, fLowerDonch(nRec), enuPCDChartZone.zone1)  ' buy signal at lower band
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRec, fLowerDonch(nRec), enuPCDChartZone.enuChartZonePricePlot)  ' buy signal at lower band
                 ' If previous bar high was at or above middle band and signal bar high is below middle band and the close is below the factor of Donchian channel then sell
             ElseIf (fDonchHigh(nRec - 1) >= fMiddleDonch(nRec - 1)) And (fDonchHigh(nRec) < fMiddleDonch(nRec)) And fClose(nRec) < fBelow Then
                 ' The high has just dropped under the middle band and the close is below fBelow.
-                oSignals.AddSignalToPlot(enuSignals.SellSignal, nRec, fMiddleDonch(nRec), enuPCDChartZone.zone1)  ' sell signal at middle band
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRec, fMiddleDonch(nRec), enuPCDChartZone.enuChartZonePricePlot)  ' sell signal at middle band
             End If
         Next nRec
         Exit Sub

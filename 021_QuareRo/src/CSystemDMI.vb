@@ -13,6 +13,12 @@ Imports System.Runtime.InteropServices
 ' 080208 - Created
 Public Class CSystemDMI
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Directional Movement +DI/-DI Crossover", "DMI", "Long when +DI crosses above -DI, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"DI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(2, New String() {"+DI", "-DI"})
+    End Sub
     '************************************************************
     ' CSystemDMI.AdvisorText
     ' --------------------------------------------------
@@ -130,7 +136,7 @@ Public Class CSystemDMI
         fADX(1) = fADXmax
         sArrayDesc(0) = ""
         sArrayDesc(1) = ""
-        oPlot.PlotFullScaleCustom(2, fADX, sArrayDesc, fAxis, fPriceMax, True, oPlot.Palette(enuPCDPalette.FromOptions))
+        oPlot.PlotFullScaleCustom(2, fADX, sArrayDesc, fAxis, fPriceMax, True, oPlot.Palette(enuPCDPalette.enuPalScale))
         'Plot +DI
         lBeg = GetStartIndex(fPlusDIP)
         ' Each DI line starts at its own offset from GetStartIndex.
@@ -172,9 +178,9 @@ Public Class CSystemDMI
             If (fLastPosDelta < fLastNegDelta) AndAlso (afPlusDIP(nRec) > afMinusDIP(nRec)) Then
                 ' The arrow is placed at the +DI value in the yellow-arrow zone; the sell uses the
                 ' -DI value.
-                oSignals.AddSignalToPlot(enuSignals.BuySignal, nRec, afPlusDIP(nRec), enuPCDChartZone.zoneYellowArrow)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRec, afPlusDIP(nRec), enuPCDChartZone.enuChartZoneSystemPlot)
             ElseIf (fLastPosDelta > fLastNegDelta) AndAlso (afPlusDIP(nRec) < afMinusDIP(nRec)) Then
-                oSignals.AddSignalToPlot(enuSignals.SellSignal, nRec, afMinusDIP(nRec), enuPCDChartZone.zoneYellowArrow)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRec, afMinusDIP(nRec), enuPCDChartZone.enuChartZoneSystemPlot)
             End If
             ' set new last array values if arrays crossed
             If afPlusDIP(nRec) <> afMinusDIP(nRec) Then

@@ -12,6 +12,12 @@ Imports System.Runtime.InteropServices
 ' 060828 - Created
 Public Class CSystemGAPB
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Gap Breakout", "GAPB", "Long on a gap up, short on a gap down, of at least the percent of the price or the multiple of the average true range.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(3, New String() {"Gap %", "ATR Multiple", "ATR Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {2, 1.5F, 14})
+        InitializeDisplaySettings(1, New String() {"Gap"})
+    End Sub
     
    
     '************************************************************
@@ -129,7 +135,7 @@ Public Class CSystemGAPB
             'Identify the gap percentage Add Signals to Array
             If (afArrLow(lRecCnt) - afArrHigh((lRecCnt - 1))) >= (fPercent * afArrHigh((lRecCnt - 1))) Then
                 ' we have a gap up day
-                oSignals.AddSignal(enuSignals.BuySignal, lRecCnt)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRecCnt)
                 ' Percent gap up: with a previous high of 50 and a fraction of 0.02, today's low
                 ' must be 51 or more. A zero percent makes any low at or above the previous high
                 ' qualify.
@@ -139,7 +145,7 @@ Public Class CSystemGAPB
                 End If
             ElseIf afArrLow(lRecCnt) - afArrHigh((lRecCnt - 1)) >= fATRMult * afAvgTR(lRecCnt) Then
                 ' we have a gap up day
-                oSignals.AddSignal(enuSignals.BuySignal, lRecCnt)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lRecCnt)
                 ' ATR gap up: with an average true range of 2 and a multiple of 1.5, the gap must
                 ' be at least 3.
                 If bPlot Then
@@ -148,7 +154,7 @@ Public Class CSystemGAPB
 
             ElseIf (afArrLow(lRecCnt - 1) - afArrHigh(lRecCnt)) >= (fPercent * afArrLow(lRecCnt - 1)) Then
                 ' we have a gap down day
-                oSignals.AddSignal(enuSignals.SellSignal, lRecCnt)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRecCnt)
                 ' Percent gap down: with a previous low of 50 and a fraction of 0.02, today's high
                 ' must be 49 or less.
                 If bPlot Then
@@ -158,7 +164,7 @@ Public Class CSystemGAPB
                 End If
             ElseIf afArrLow((lRecCnt - 1)) - afArrHigh(lRecCnt) >= fATRMult * afAvgTR(lRecCnt) Then
                 ' we have a gap down day
-                oSignals.AddSignal(enuSignals.SellSignal, lRecCnt)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lRecCnt)
                 If bPlot Then
                     oPlot.PlotPriceEngulfRect((lRecCnt - 1), lRecCnt, afArrHigh((lRecCnt - 1)), afArrLow(lRecCnt), anLineColor(0), anLineStyle(0), anLineWidth(0))
                 End If

@@ -10,6 +10,12 @@ Imports ZenveLor
 ''' moving the other way, with "large" measured against Wilder's volatility.
 ''' </summary>
 Public Class CSystemHeikenAshiReversal : Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Heiken-Ashi Reversal", "HeikenAshiReversal", "Signals a bar whose body exceeds a multiple of Wilder's volatility after more than the given number of bars moving the other way.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(3, New String() {"Bars", "Body Size", "Volatility Periods"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {3, 1.5F, 14})
+        InitializeDisplaySettings(0)
+    End Sub
 
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, _
                                     ByVal oSignals As CSignalsBase, _
@@ -99,13 +105,13 @@ Public Class CSystemHeikenAshiReversal : Inherits CSystemBase
                 ' only if at least 4 open-above-close bars were counted since the last reset.
                 If (afClose(nIndex) - afOpen(nIndex)) > (afATR(nIndex) * fSize) Then
                     If nGreenBarCount > nBars Then
-                        oSignals.AddSignal(enuSignals.SignalHeikenAshiReversalLong, nIndex)
+                        oSignals.AddSignal(enuSignals.enuSignalsLong, nIndex)
                     End If
                     ' The count is cleared on every large up bar, even when no signal was added.
                     nGreenBarCount = 0
                 ElseIf (afOpen(nIndex) - afClose(nIndex)) > (afATR(nIndex) * fSize) Then
                     If nRedBarCount > nBars Then
-                        oSignals.AddSignal(enuSignals.SignalHeikenAshiReversalShort, nIndex)
+                        oSignals.AddSignal(enuSignals.enuSignalsShort, nIndex)
                     End If
                     nRedBarCount = 0
                 End If

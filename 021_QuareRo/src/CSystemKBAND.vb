@@ -6,6 +6,12 @@ Imports ZenveLor
 
 
 Public Class CSystemKBAND : Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Kirshenbaum Band", "KBAND", "Long when the low comes back above the lower band of standard errors around an EMA after breaking it, short when the high comes back below the upper band.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"EMA Periods", "Deviations", "Standard Error Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {20, 2, 20})
+        InitializeDisplaySettings(3, New String() {"EMA", "Upper Band", "Lower Band"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -199,10 +205,10 @@ Public Class CSystemKBAND : Inherits CSystemBase
             ' The long check comes first. When both flags are armed, a bar that satisfies both
             ' fires only the long signal, and bLong stays set.
             If (bShort = True) And (afLow(i) > afDest4(i)) Then
-                oSignals.AddSignalToPlot(enuSignals.SignalKBANDLong, i, afDest2(i), enuPCDChartZone.clsPCDChartZone_1)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afDest2(i), enuPCDChartZone.enuChartZonePricePlot)
                 bShort = False
             ElseIf (bLong = True) And (afHigh(i) < afDest3(i)) Then
-                oSignals.AddSignalToPlot(enuSignals.SignalKBANDShort, i, afDest2(i), enuPCDChartZone.clsPCDChartZone_1)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afDest2(i), enuPCDChartZone.enuChartZonePricePlot)
                 bLong = False
             End If
             i += 1

@@ -10,6 +10,12 @@ Imports ZenveLor
 ''' produce divergence signals.
 ''' </summary>
 Public Class CSystemMACD : Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("MACD Divergence", "MACD", "Signals where the close and the MACD diverge at the MACD's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(4, New String() {"Short Periods", "Long Periods", "Divergence Periods", "Confirm Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {12, 26, 50, 50})
+        InitializeDisplaySettings(2, New String() {"MACD", "Divergence"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeStack As String = String.Empty
@@ -133,10 +139,10 @@ Public Class CSystemMACD : Inherits CSystemBase
 
             ' Only afSignal(0) and afSignal(1) are set, to the MACD low and high. Their labels are
             ' empty strings.
-            oPlot.PlotFullScaleCustom(CShort(enuPCDChartZone.clsPCDChartZone_2), _
+            oPlot.PlotFullScaleCustom(2, _
                                         afSignal, asDesc, _
                                         afMACD, afMACD, True, _
-                                        oPlot.Palette(enuPCDPalette.clsPCD_SIGNAL_PALETTE))
+                                        oPlot.Palette(enuPCDPalette.enuPalScale))
 
             oPlot.PlotFullIndicator(lStartRec + nIndex, _
                                     lEndRec, _

@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' MACD crossover system. It signals when the MACD crosses its own EMA.
 ''' </summary>
 Public Class CSystemMACM : Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("MACD Moving Average Crossover", "MACM", "Long when the MACD crosses above its moving average, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(3, New String() {"MACD MA Periods", "Short Periods", "Long Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {9, 12, 26})
+        InitializeDisplaySettings(2, New String() {"MACD", "MACD MA"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeStack As String = String.Empty
@@ -110,12 +116,12 @@ Public Class CSystemMACM : Inherits CSystemBase
                 ' A long signal fires when MACD is above its EMA now and was below it on the last
                 ' bar where the two differed. Bars where they are equal are skipped. Example:
                 ' -0.2/0.1, then 0.1/0.1, then 0.3/0.2 gives a long signal on the third bar.
-                oSignals.AddSignalToPlot(enuSignals.SignalMACDCrossLong, nIndex, _
-                                    afMACD(nIndex), enuPCDChartZone.clsPCDChartZone_NA)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nIndex, _
+                                    afMACD(nIndex), enuPCDChartZone.enuChartZoneSystemPlot)
             ElseIf (afMACD(nIndex) < afMACDMA(nIndex)) AndAlso _
                     (fLow > fHigh) Then
-                oSignals.AddSignalToPlot(enuSignals.SignalMACDCrossShort, nIndex, _
-                                    afMACD(nIndex), enuPCDChartZone.clsPCDChartZone_NA)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nIndex, _
+                                    afMACD(nIndex), enuPCDChartZone.enuChartZoneSystemPlot)
             End If
 
             ' remember the last values where MACD and its MA differ
@@ -139,10 +145,10 @@ Public Class CSystemMACM : Inherits CSystemBase
                 fHigh = oIndicators.indMax(lStartRec, nDataLength, afMACD)
 
                 afSignal(0) = fLow : afSignal(1) = fHigh
-                oPlot.PlotFullScaleCustom(CShort(enuPCDChartZone.clsPCDChartZone_2), _
+                oPlot.PlotFullScaleCustom(2, _
                                             afSignal, asDesc, _
                                             afpivotlow, afpivothigh, True, _
-                                            oPlot.Palette(enuPCDPalette.clsPCD_SIGNAL_PALETTE))
+                                            oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 oPlot.PlotFullIndicator(lStartRec + nIndex, _
                                         lEndRec, _

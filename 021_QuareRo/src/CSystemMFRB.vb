@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' Money Flow Index reversal system. It signals when the MFI crosses the midpoint of 50.
 ''' </summary>
 Public Class CSystemMFRB : Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Money Flow Index Reversal", "MFRB", "Long when the money flow index rises through 50, short when it falls through 50.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"MFI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(1, New String() {"MFI"})
+    End Sub
     '//////////////////////////////////////////////////////////////////////////
     ' MFRB.vb - Money Flow Index Reversals (long/short)
     '//////////////////////////////////////////////////////////////////////////
@@ -100,11 +106,11 @@ Public Class CSystemMFRB : Inherits CSystemBase
 
                 ' 45 and 55 are the positions of the signal markers, just below and just above the
                 ' midline.
-                oSignals.AddSignalToPlot(enuSignals.SignalMFIReversalLong, nIndex, 45.0F, CType(enuPCDChartZone.clsPCDChartZone_NA, enuPCDChartZone))
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nIndex, 45.0F, CType(enuPCDChartZone.enuChartZoneSystemPlot, enuPCDChartZone))
             ElseIf afMFI(nIndex - 1) > MFI_MIDPOINT AndAlso _
                         afMFI(nIndex) <= MFI_MIDPOINT Then
 
-                oSignals.AddSignalToPlot(enuSignals.SignalMFIReversalShort, nIndex, 55.0F, CType(enuPCDChartZone.clsPCDChartZone_NA, enuPCDChartZone))
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nIndex, 55.0F, CType(enuPCDChartZone.enuChartZoneSystemPlot, enuPCDChartZone))
             End If
         Next nIndex
 
@@ -121,11 +127,11 @@ Public Class CSystemMFRB : Inherits CSystemBase
             afSignal(2) = 100.0F : asDesc(2) = "100"
             nIndex = GetStartIndex(afMFI)
 
-            oPlot.PlotFullScaleCustom(CShort(enuPCDChartZone.clsPCDChartZone_3), _
+            oPlot.PlotFullScaleCustom(3, _
                                         afSignal, asDesc, _
                                         afOscDummy, afHiDummy, _
                                         False, _
-                                        oPlot.Palette(enuPCDPalette.clsPCD_SIGNAL_PALETTE))
+                                        oPlot.Palette(enuPCDPalette.enuPalScale))
 
             oPlot.PlotFullIndicator(lStartRec + nIndex, lEndRec, _
                                     afMFI, _

@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemMFRC
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Money Flow Index Crossover", "MFRC", "Long when the money flow index rises through the lower level, short when it falls through the upper level.")
+	    InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+	    InitializeParameters(3, New String() {"MFI Periods", "Lower Level", "Upper Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 20, 80})
+	    InitializeDisplaySettings(1, New String() {"MFI"})
+	End Sub
 	Private Const MFI_MIDPOINT As Single = 50.0F
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer 
 		Dim sNatErrInfo As String = String.Empty
@@ -86,10 +92,10 @@ Boolean)
 			If (afIndicator(i - 1) < lLowerLevel) AndAlso (afIndicator(i) >= lLowerLevel) Then
 				' The buy marker sits 5 points below the lower level, e.g. level 20 draws it at
 				' 15.
-				oSignals.AddSignalToPlot(enuSignals.Buy, i, lLowerLevel - 5, enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, lLowerLevel - 5, enuPCDChartZone.enuChartZoneSystemPlot)
 			End If
 			If (afIndicator(i - 1) > lUpperLevel) AndAlso (afIndicator(i) <= lUpperLevel) Then
-				oSignals.AddSignalToPlot(enuSignals.Sell, i, lUpperLevel + 5, enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, lUpperLevel + 5, enuPCDChartZone.enuChartZoneSystemPlot)
 			End If
 		Next i
 		
@@ -116,7 +122,7 @@ Boolean)
 
 		lStartIndex = GetStartIndex(afIndicator)
 		' Five scale lines: the two user levels, the midpoint 50, and the 0 and 100 bounds.
-		oPlot.PlotFullScaleCustom(5, afSignalLevels, asFLevels, afDisplayIndicator, afThick, False, oPlot.Palette(enuPCDPalette.NS_PALETTE_PRIMARY))
+		oPlot.PlotFullScaleCustom(5, afSignalLevels, asFLevels, afDisplayIndicator, afThick, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 		oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afIndicator, manLineColor(0), manLineStyle(0), manLineWidth(0), afDisplayIndicator, afThick)
 		oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), afDisplayIndicator, afThick)
 	End Sub

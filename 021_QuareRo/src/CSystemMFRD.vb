@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemMFRD
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Money Flow Index Divergence", "MFRD", "Signals where the close and the money flow index diverge at the index's zigzag peaks and valleys.")
+	    InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+	    InitializeParameters(3, New String() {"MFI Periods", "Peak Divergence Window", "Divergence Length"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 50, 50})
+	    InitializeDisplaySettings(2, New String() {"MFI", "Divergence"})
+	End Sub
 	Private Const MFI_MIDPOINT As Single = 50.0F
 	
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer 
@@ -114,7 +120,7 @@ Boolean)
 			lStartIndex = GetStartIndex(afIndicator)
 			' Only three scale lines here, 0, the midpoint 50 and 100; this system has no user
 			' levels.
-			oPlot.PlotFullScaleCustom(3, afSignalLevels, asFLevels, afDisplayIndicator, afThick, False, oPlot.Palette(enuPCDPalette.NS_PALETTE_PRIMARY))
+			oPlot.PlotFullScaleCustom(3, afSignalLevels, asFLevels, afDisplayIndicator, afThick, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 			oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afIndicator, manLineColor(0), manLineStyle(0), manLineWidth(0), afDisplayIndicator, afThick)
 			oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), afIndicator, afIndicator)
 		End If

@@ -11,6 +11,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemMOMP
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Momentum Peak", "MOMP", "Long when momentum turns up after falling through 100, short when it turns down after rising through 100.")
+	    InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+	    InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {10})
+	    InitializeDisplaySettings(1, New String() {"Momentum"})
+	End Sub
 	Public Overrides ReadOnly Property AdvisorText() As String
 		Get
 			Dim sNatErrInfo As String = String.Empty
@@ -96,7 +102,7 @@ Public Class CSystemMOMP
         asFLevels(1) = CStr(100)
         afSignalLevels(2) = fMax
         asFLevels(2) = ""
-        oPlot.PlotFullScaleCustom(3, afSignalLevels, asFLevels, afMOM, afMOM, True, oPlot.Palette(enuPCDPalette.NS_PALETTE_PRIMARY))
+        oPlot.PlotFullScaleCustom(3, afSignalLevels, asFLevels, afMOM, afMOM, True, oPlot.Palette(enuPCDPalette.enuPalScale))
         'Plot the indicator
         oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afMOM, manLineColor(0), manLineStyle(0), manLineWidth(0), afMOM, afMOM)
         'Plot the buy/sell lines
@@ -124,26 +130,26 @@ Public Class CSystemMOMP
             ' Needs an armed buy, a previous value below 100 and a rise, e.g. 98 then 99 fires a
             ' buy at 99.
             If Not bPeakFound AndAlso afDest(i) > fOldYValue AndAlso fOldYValue < 100 AndAlso bBuySignalOn = True Then
-                oSignals.AddSignalToPlot(enuSignals.Buy, i, afDest(i), enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
-                lLastSignal = enuSignals.Buy
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afDest(i), enuPCDChartZone.enuChartZoneSystemPlot)
+                lLastSignal = enuSignals.enuSignalsLong
                 bBuySignalOn = False
                 bSellSignalOn = True
             ElseIf Not bPeakFound AndAlso afDest(i) < fOldYValue AndAlso fOldYValue > 100 AndAlso bSellSignalOn = True Then
-                oSignals.AddSignalToPlot(enuSignals.Sell, i, afDest(i), enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
-                lLastSignal = enuSignals.Sell
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afDest(i), enuPCDChartZone.enuChartZoneSystemPlot)
+                lLastSignal = enuSignals.enuSignalsShort
                 bBuySignalOn = True
                 bSellSignalOn = False
             ElseIf fOldYValue > 100 AndAlso afDest(i) < 100 Then
                 ' A cross down re-arms the buy only after a buy or before the first cross. After a
                 ' sell the buy is already armed.
-                If lLastSignal = enuSignals.Buy OrElse bNeutral Then
-                    lLastSignal = enuSignals.None
+                If lLastSignal = enuSignals.enuSignalsLong OrElse bNeutral Then
+                    lLastSignal = enuSignals.enuSignalsNone
                     bBuySignalOn = True
                     bNeutral = False
                 End If
             ElseIf fOldYValue < 100 AndAlso afDest(i) > 100 Then
-                If lLastSignal = enuSignals.Sell OrElse bNeutral Then
-                    lLastSignal = enuSignals.None
+                If lLastSignal = enuSignals.enuSignalsShort OrElse bNeutral Then
+                    lLastSignal = enuSignals.enuSignalsNone
                     bSellSignalOn = True
                     bNeutral = False
                 End If

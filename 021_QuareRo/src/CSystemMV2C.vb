@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemMV2C
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Two Moving Average Crossover", "MV2C", "Long when the fast exponential average of the close crosses above the slow one, short when it crosses below.")
+	    InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+	    InitializeParameters(2, New String() {"Fast Periods", "Slow Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 30})
+	    InitializeDisplaySettings(2, New String() {"Fast Average", "Slow Average"})
+	End Sub
 	''' <summary>
 	''' Both averages must be warmed up, so the larger of the two maximum lengths is returned.
 	''' </summary>
@@ -91,10 +97,10 @@ As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean)
 		lStartIndex = lStartRec + lTotalLen - 1
 		For i = lStartIndex To lEndRec
 			If afOldFastMA < afOldSlowMA AndAlso afFastMA(i) > afSlowMA(i) Then
-				oSignals.AddSignalToPlot(enuSignals.Buy, i, afFastMA(i), enuPCDChartZone.NS_ZONE_PRICE_PRIMARY)
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afFastMA(i), enuPCDChartZone.enuChartZonePricePlot)
 			ElseIf afOldFastMA > afOldSlowMA AndAlso afFastMA(i) < afSlowMA(i) Then
 				' A sell marker is placed on the slow average, a buy marker on the fast one.
-				oSignals.AddSignalToPlot(enuSignals.Sell, i, afSlowMA(i), enuPCDChartZone.NS_ZONE_PRICE_PRIMARY)
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afSlowMA(i), enuPCDChartZone.enuChartZonePricePlot)
 			End If
 			' The previous values are kept while the averages are equal, so touching does not
 			' break a cross. With fast 9, 10, 11 against slow 10, 10, 10, a buy fires on the third

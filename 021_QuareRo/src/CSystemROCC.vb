@@ -10,6 +10,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemROCC
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Rate of Change Swing", "ROCC", "Long when the rate of change turns up below minus the level, short when it turns down above the level.")
+	    InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+	    InitializeParameters(2, New String() {"ROC Periods", "Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {12, 5})
+	    InitializeDisplaySettings(1, New String() {"ROC"})
+	End Sub
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer 
 		Dim sNatErrInfo As String = String.Empty
 		
@@ -98,7 +104,7 @@ Boolean)
         ' The min and max lines get no labels; only the band and zero are labelled.
         afSignalLevels(3) = fSignalMin
         afSignalLevels(4) = fSignalMax
-        oPlot.PlotFullScaleCustom(5, afSignalLevels, asFLevels, afROC, afROC, True, oPlot.Palette(enuPCDPalette.NS_PALETTE_PRIMARY))
+        oPlot.PlotFullScaleCustom(5, afSignalLevels, asFLevels, afROC, afROC, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
         oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afROC, manLineColor(0), manLineStyle(0), manLineWidth(0), afROC, afROC)
 		oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), afROC, afROC)
@@ -142,24 +148,24 @@ Boolean)
 		For i = i + 1 To lEndRec
 			' E.g. with level -5, -8 then -6 fires a buy at -6.
 			If bBuySignalOn = True AndAlso fOldYValue < fLevel1 AndAlso afDest(i) > fOldYValue Then
-				oSignals.AddSignalToPlot(enuSignals.Buy, i, afDest(i), enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
-				lLastSignal = enuSignals.Buy
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afDest(i), enuPCDChartZone.enuChartZoneSystemPlot)
+				lLastSignal = enuSignals.enuSignalsLong
 				bBuySignalOn = False
 				bSellSignalOn = True
 			ElseIf bSellSignalOn = True AndAlso fOldYValue > fLevel2 AndAlso afDest(i) < fOldYValue Then
-				oSignals.AddSignalToPlot(enuSignals.Sell, i, afDest(i), enuPCDChartZone.NS_ZONE_INDEX_INDICATOR)
-				lLastSignal = enuSignals.Sell
+				oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afDest(i), enuPCDChartZone.enuChartZoneSystemPlot)
+				lLastSignal = enuSignals.enuSignalsShort
 				bBuySignalOn = True
 				bSellSignalOn = False
 			ElseIf fOldYValue > fLevel1 AndAlso afDest(i) < fLevel1 Then
-				If lLastSignal = enuSignals.Buy OrElse bNeutral = True Then
-					lLastSignal = enuSignals.None
+				If lLastSignal = enuSignals.enuSignalsLong OrElse bNeutral = True Then
+					lLastSignal = enuSignals.enuSignalsNone
 					bBuySignalOn = True
 					bNeutral = False
 				End If
 			ElseIf fOldYValue < fLevel2 AndAlso afDest(i) > fLevel2 Then
-				If lLastSignal = enuSignals.Sell OrElse bNeutral = True Then
-					lLastSignal = enuSignals.None
+				If lLastSignal = enuSignals.enuSignalsShort OrElse bNeutral = True Then
+					lLastSignal = enuSignals.enuSignalsNone
 					bSellSignalOn = True
 					bNeutral = False
 				End If

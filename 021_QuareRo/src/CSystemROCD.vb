@@ -4,6 +4,12 @@ Imports ZenveLor
 
 Public Class CSystemROCD
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Rate of Change Divergence", "ROCD", "Signals where the close and the rate of change diverge at its zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(3, New String() {"ROC Periods", "Lock-Out Interval", "Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {12, 50, 50})
+        InitializeDisplaySettings(2, New String() {"ROC", "Divergence"})
+    End Sub
 
     ''' <summary>
     ''' Warm-up is the first maximum parameter, the ROC look-back. If the filter catches an
@@ -107,7 +113,7 @@ Public Class CSystemROCD
             asPlotLabel(0) = ""
             afPlotBottom(1) = oIndicators.indMax(lStartRec, lPeriods, afROC)
             asPlotLabel(1) = ""
-            oPlot.PlotFullScaleCustom(enuPlotScaleType.peStandardCustom2, afPlotBottom, asPlotLabel, Nothing, Nothing, True, oPlot.Palette(enuPCDPalette.pePalette_Split))
+            oPlot.PlotFullScaleCustom(2, afPlotBottom, asPlotLabel, Nothing, Nothing, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lIndex, lEndRec, afROC, manLineColor(0), manLineStyle(0), manLineWidth(0), Nothing, Nothing)
 
             oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), Nothing, Nothing)

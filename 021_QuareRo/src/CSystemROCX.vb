@@ -8,6 +8,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemROCX
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Rate of Change Crossover", "ROCX", "Long when the rate of change rises back through minus the level, short when it falls back through the level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"ROC Periods", "Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {12, 5})
+        InitializeDisplaySettings(1, New String() {"ROC"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeError As String = ""
@@ -99,7 +105,7 @@ Public Class CSystemROCX
             afPlotData(2) = 0
             asLabels(2) = CStr(0)
 
-            oPlot.PlotFullScaleCustom(enuPlotScaleType.peStandardCustom, afPlotData, asLabels, Nothing, Nothing, True, oPlot.Palette(enuPCDPalette.pePalette_Split))
+            oPlot.PlotFullScaleCustom(3, afPlotData, asLabels, Nothing, Nothing, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, afROC, manLineColor(0), manLineStyle(0), manLineWidth(0), Nothing, Nothing)
 
             oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), Nothing, Nothing)
@@ -149,13 +155,13 @@ Public Class CSystemROCX
             ' it. A value resting exactly on the level for several records therefore signals only
             ' once.
             If ((afData(l1 - 1) < fLevel1) AndAlso (afData(l1) >= fLevel1)) Then
-                oSignals.AddSignalToPlot(enuSignals.schtBullSignal, l1, fLevel1, enuPCDChartZone.peChartZone_Default)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, l1, fLevel1, enuPCDChartZone.enuChartZoneSystemPlot)
             End If
 
             ' The buy and sell tests are independent. With a level parameter of 0 or more, both
             ' can't hold on one record: the previous value can't be both below -L and above L.
             If ((afData(l1 - 1) > flevel2) AndAlso (afData(l1) <= flevel2)) Then
-                oSignals.AddSignalToPlot(enuSignals.schtBearSignal, l1, flevel2, enuPCDChartZone.peChartZone_Default)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, l1, flevel2, enuPCDChartZone.enuChartZoneSystemPlot)
             End If
 
             l1 = l1 + 1

@@ -11,6 +11,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemRSIC
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("RSI Crossover", "RSIC", "Long when the RSI rises through the first level, short when it falls through the second, once an earlier crossing has armed the side.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"RSI Periods", "Level 1", "Level 2"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 30, 70})
+        InitializeDisplaySettings(1, New String() {"RSI"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -113,7 +119,7 @@ Public Class CSystemRSIC
             asMaxParmArr(0) = lLevel1.ToString
             afMaxParmArr(1) = lLevel2
             asMaxParmArr(1) = lLevel2.ToString
-            oPlot.PlotFullScaleCustom(2, afMaxParmArr, asMaxParmArr, afArrLo1, afArrHi1, False, oPlot.Palette(ZenveLor.enuPCDPalette.PCDPALETTE_GRID))
+            oPlot.PlotFullScaleCustom(2, afMaxParmArr, asMaxParmArr, afArrLo1, afArrHi1, False, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator((lStartRec + lStartRSIRec), lEndRec, afRSI, Me.manLineColor(0), Me.manLineStyle(0), Me.manLineWidth(0), afArrLo1, afArrHi1)
 
             oPlot.PlotFullSignals(oSignals, afRSI, afRSI)
@@ -180,7 +186,7 @@ Public Class CSystemRSIC
             If Not bCrossOver And afData(lCurrRec) > lLevel1 And fCurrentValue <= lLevel1 And bWriteNewHigh2 Then
 
                 bNewCrossOver = True
-                oSignals.AddSignalToPlot(enuSignals.SIGNAL_BULLISH, lCurrRec, lLevel1, enuPCDChartZone.PCD_INDICATOR)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCurrRec, lLevel1, enuPCDChartZone.enuChartZoneSystemPlot)
                 i = 1
                 bWriteNewHigh2 = False
                 ' After a bullish signal the bearish one is armed straight away.
@@ -190,7 +196,7 @@ Public Class CSystemRSIC
             ElseIf Not bCrossOver And afData(lCurrRec) < lLevel2 And fCurrentValue >= lLevel2 And bWriteNewLow1 Then
 
                 bNewCrossOver = True
-                oSignals.AddSignalToPlot(enuSignals.SIGNAL_BEARISH, lCurrRec, lLevel2, enuPCDChartZone.PCD_INDICATOR)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lCurrRec, lLevel2, enuPCDChartZone.enuChartZoneSystemPlot)
                 i = 2
                 bWriteNewLow1 = False
                 bWriteNewHigh2 = True

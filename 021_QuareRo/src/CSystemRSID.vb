@@ -8,6 +8,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemRSID
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Relative Strength Divergence", "RSID", "Signals where the close and the RSI diverge at the RSI's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(3, New String() {"RSI Periods", "Lock-Out Interval", "Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 50, 50})
+        InitializeDisplaySettings(2, New String() {"RSI", "Divergence"})
+    End Sub
 
 
     '************************************************************************
@@ -139,7 +145,7 @@ Public Class CSystemRSID
             asPlotLabel(0) = ""
             asPlotLabel(1) = ""
             ' The same bound arrays go to both the scale and the indicator line.
-            oPlot.PlotFullScaleCustom(enuPlotScaleType.peStandardCustom2, afPlotBottom, asPlotLabel, afLowPrice, afHiPrice, True, oPlot.Palette(enuPCDPalette.pePalette_Split))
+            oPlot.PlotFullScaleCustom(2, afPlotBottom, asPlotLabel, afLowPrice, afHiPrice, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lIndex, lEndRec, afROC, manLineColor(0), manLineStyle(0), manLineWidth(0), afLowPrice, afHiPrice)
             oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), Nothing, Nothing)
         End If		'If (bPlot) Then

@@ -8,6 +8,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemRSIP
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Relative Strength Index Peak", "RSIP", "Long when the RSI turns up below the buy level after crossing it, short when it turns down above the sell level after crossing it.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"RSI Periods", "Buy Level", "Sell Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 30, 70})
+        InitializeDisplaySettings(1, New String() {"RSI"})
+    End Sub
 
 
     '************************************************************************
@@ -135,7 +141,7 @@ Public Class CSystemRSIP
             afPlotData(1) = fLevelLow
             asPlotLabel(1) = CStr(fLevelLow)
 
-            oPlot.PlotFullScaleCustom(enuPlotScaleType.peStandardCustom2, afPlotData, asPlotLabel, afLowIndicator, afHiIndicator, False, oPlot.Palette(enuPCDPalette.pePalette_Split))
+            oPlot.PlotFullScaleCustom(2, afPlotData, asPlotLabel, afLowIndicator, afHiIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lIndex, lEndRec, afRSI, manLineColor(0), manLineStyle(0), manLineWidth(0), afLowIndicator, afHiIndicator)
             oPlot.PlotFullSignals(CType(oSignals, CSignalsExBase), Nothing, Nothing)
         End If		'If (bPlot) Then
@@ -183,16 +189,16 @@ Public Class CSystemRSIP
             ' bDiverge.
             If ((Not bValleyed) AndAlso (bCrossed = True) AndAlso (fPrevValue < fLevel1) AndAlso (afDest(l1) > fPrevValue)) Then
                 bPeaked = True
-                oSignals.AddSignalToPlot(enuSignals.schtBullSignal, l1, afDest(l1), enuPCDChartZone.peChartZone_Default)
-                eFirstSpecial = enuSignals.schtBullSignal
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, l1, afDest(l1), enuPCDChartZone.enuChartZoneSystemPlot)
+                eFirstSpecial = enuSignals.enuSignalsLong
                 bCrossed = False
                 bDiverge = True
             ElseIf ((Not bValleyed) AndAlso (bDiverge = True) AndAlso (fPrevValue > fLevel2) AndAlso (afDest(l1) < fPrevValue)) Then
                 ' Bear signal: armed by bDiverge, with the previous RSI above fLevel2 and the
                 ' current value lower. It re-arms the bull side at once through bCrossed.
                 bPeaked = True
-                oSignals.AddSignalToPlot(enuSignals.schtBearSignal, l1, afDest(l1), enuPCDChartZone.peChartZone_Default)
-                eFirstSpecial = enuSignals.schtBearSignal
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, l1, afDest(l1), enuPCDChartZone.enuChartZoneSystemPlot)
+                eFirstSpecial = enuSignals.enuSignalsShort
                 bCrossed = True
                 bDiverge = False
             Else
@@ -200,7 +206,7 @@ Public Class CSystemRSIP
                 ' through fLevel1 arms the bull side only if the last signal was a bull or nothing
                 ' has armed yet.
                 If ((fPrevValue > fLevel1) AndAlso (afDest(l1) < fLevel1)) Then
-                    If ((eFirstSpecial = enuSignals.schtBullSignal) OrElse (bBreakout)) Then
+                    If ((eFirstSpecial = enuSignals.enuSignalsLong) OrElse (bBreakout)) Then
                         eFirstSpecial = 0
                         bCrossed = True
                         bBreakout = False
@@ -208,7 +214,7 @@ Public Class CSystemRSIP
                 ElseIf ((fPrevValue < fLevel2) AndAlso (afDest(l1) > fLevel2)) Then
                     ' A rise through fLevel2 arms the bear side only after a bear signal or as the
                     ' first arming.
-                    If ((eFirstSpecial = enuSignals.schtBearSignal) OrElse (bBreakout)) Then
+                    If ((eFirstSpecial = enuSignals.enuSignalsShort) OrElse (bBreakout)) Then
                         eFirstSpecial = 0
                         bDiverge = True
                         bBreakout = False

@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemRWI
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Random Walk Breakout", "RWI", "Long while the random walk index of the highs is above 1, short while that of the lows is below -1.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {2, 14})
+        InitializeDisplaySettings(2, New String() {"RWI High", "RWI Low"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -96,9 +102,9 @@ Public Class CSystemRWI
                 ' do nothing ambiguous
             ElseIf bRWIAbove1 Then
                 ' Bullish marks sit at -1 and bearish marks at 1 on the indicator pane.
-                oSignals.AddSignalToPlot(enuSignals.SIGNAL_BULLISH, iRec1, -1, enuPCDChartZone.PCD_INDICATOR)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, iRec1, -1, enuPCDChartZone.enuChartZoneSystemPlot)
             ElseIf bRWIBelowm1 Then
-                oSignals.AddSignalToPlot(enuSignals.SIGNAL_BEARISH, iRec1, 1, enuPCDChartZone.PCD_INDICATOR)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, iRec1, 1, enuPCDChartZone.enuChartZoneSystemPlot)
             End If
         Next
 
@@ -126,7 +132,7 @@ Public Class CSystemRWI
             asMaxParmArr(4) = -1
 
             oPlot.PlotFullScaleCustom(5, afMaxParmArr, asMaxParmArr, _
-                afMinArr, afMaxArr, True, oPlot.Palette(ZenveLor.enuPCDPalette.PCDPALETTE_GRID))
+                afMinArr, afMaxArr, True, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalScale))
 
             lStartIndex = GetStartIndex(afRWIHi)
             oPlot.PlotFullIndicator(lStartIndex, lEndRec, _

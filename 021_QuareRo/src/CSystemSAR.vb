@@ -10,6 +10,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemSAR
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Parabolic SAR", "SAR", "Long when price crosses above the parabolic stop and reverse, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"Acceleration Step", "Acceleration Maximum"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {0.02F, 0.2F})
+        InitializeDisplaySettings(2, New String() {"Bullish SAR", "Bearish SAR"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
@@ -153,7 +159,7 @@ Public Class CSystemSAR
                     If Not bFirstSignal Then
                         ' The signal is placed at this record's stop value. The finished bullish
                         ' stretch is drawn from after the last drawn record up to this one.
-                        oSignals.AddSignalToPlot(enuSignals.SIGNAL_BEARISH, i, afSAR(i), enuPCDChartZone.PCD_PRICE)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afSAR(i), enuPCDChartZone.enuChartZonePricePlot)
                         If bPlot Then
                             oPlot.PlotPriceIndicator(nRecNum + 1, i, afSAR, anLineColor(0), anLineStyle(0), anLineWidth(0))
                             nRecNum = i
@@ -201,7 +207,7 @@ Public Class CSystemSAR
                     nBullBear = 1                                'Turned bullish
                     nBarsFromExtreme = -1
                     If Not bFirstSignal Then
-                        oSignals.AddSignalToPlot(enuSignals.SIGNAL_BULLISH, i, afSAR(i), enuPCDChartZone.PCD_PRICE)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afSAR(i), enuPCDChartZone.enuChartZonePricePlot)
                         If bPlot Then
                             oPlot.PlotPriceIndicator(nRecNum + 1, i, afSAR, anLineColor(1), anLineStyle(1), anLineWidth(1))
                             nRecNum = i

@@ -8,6 +8,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemSTOC
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Stochastic Crossover", "STOC", "Long when the stochastic rises through the low level, short when it falls through the high level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(5, New String() {"K Periods", "K Smoothing", "D Periods", "Low Level", "High Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 3, 3, 20, 80})
+        InitializeDisplaySettings(2, New String() {"%K", "%D"})
+    End Sub
 
     ''' <summary>
     ''' Warm-up is the sum of the largest K periods, K smoothing and D periods. For example, 14 + 3
@@ -164,11 +170,11 @@ Public Class CSystemSTOC
             ' The same afPlotDataY and afPlotDataX arrays go to the scale, both lines and the
             ' signals, so everything is drawn against one scale.
             oPlot.PlotFullScaleCustom( _
-            enuPCDScaleLabel.SCALELABEL_BASELINE, _
+            2, _
             afPlotData, _
             asLabel, _
             afPlotDataY, _
-            afPlotDataX, True, oPlot.Palette(enuPCDPalette.PCD_NSPALETTE_PLOTAREA))
+            afPlotDataX, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             ' ****************************************************************************
             '   Plot the STOC
             ' ****************************************************************************
@@ -226,7 +232,7 @@ Public Class CSystemSTOC
         ' After a bar where an up-cross of fLevel1 or a down-cross of flevel2 fires, the next bar
         ' cannot fire another one. Any other bar clears the flag.
         Dim bSkipIndex As Boolean
-        ' Indexed by enuSignals.BUY and SHORT, so those values must lie in 0 to 2. All entries
+        ' Indexed by enuSignals.enuSignalsLong and SHORT, so those values must lie in 0 to 2. All entries
         ' start False. A crossing therefore adds nothing until its side has been armed.
         Dim bNewSignal(2) As Boolean
         Dim fPrevVal As Single
@@ -268,14 +274,14 @@ Public Class CSystemSTOC
             '   Generate a buy signal if appropriate
             If bSkipIndex = False And afData(i) > fLevel1 And fPrevVal <= fLevel1 Then
                 '   Create a buy signal
-                If bNewSignal(enuSignals.BUY) Then
+                If bNewSignal(enuSignals.enuSignalsLong) Then
                     ' Only reached once BUY is armed. Arming happens on a down-cross of fLevel1
                     ' while long or on the first such cross, or after a SHORT signal.
-                    oSignals.AddSignalToPlot(enuSignals.BUY, i, fLevel1, enuPCDChartZone.PCD_PRIMARY)
-                    lCurrSignal = enuSignals.BUY
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fLevel1, enuPCDChartZone.enuChartZoneSystemPlot)
+                    lCurrSignal = enuSignals.enuSignalsLong
                     ' A buy arms the opposite side, so the next qualifying down-cross of flevel2
                     ' emits SHORT.
-                    bNewSignal(enuSignals.SHORT) = True
+                    bNewSignal(enuSignals.enuSignalsShort) = True
                 End If
                 bSkipIndex = True
                 '//////////////////////////////////////////////////////////////////////////////
@@ -285,10 +291,10 @@ Public Class CSystemSTOC
                 '   Generate a sell signal if appropriate
             ElseIf bSkipIndex = False And afData(i) < flevel2 And fPrevVal >= flevel2 Then
                 '   Create a sell signal
-                If bNewSignal(enuSignals.SHORT) Then
-                    oSignals.AddSignalToPlot(enuSignals.SHORT, i, flevel2, enuPCDChartZone.PCD_PRIMARY)
-                    lCurrSignal = enuSignals.SHORT
-                    bNewSignal(enuSignals.BUY) = True
+                If bNewSignal(enuSignals.enuSignalsShort) Then
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, flevel2, enuPCDChartZone.enuChartZoneSystemPlot)
+                    lCurrSignal = enuSignals.enuSignalsShort
+                    bNewSignal(enuSignals.enuSignalsLong) = True
                 End If
                 bSkipIndex = True
                 '//////////////////////////////////////////////////////////////////////////////////////////////////
@@ -299,11 +305,11 @@ Public Class CSystemSTOC
                 '   Generate an exit from a Long position if appropriate
                 '   Create a new position on the other side if we are already
                 '   positioned on another side
-                If lCurrSignal = enuSignals.BUY Or bFirstTime Then
+                If lCurrSignal = enuSignals.enuSignalsLong Or bFirstTime Then
                     ' A down-cross of fLevel1 while long, or the very first such cross, leaves the
                     ' position flat and arms BUY for the next up-cross.
                     lCurrSignal = 0
-                    bNewSignal(enuSignals.BUY) = True
+                    bNewSignal(enuSignals.enuSignalsLong) = True
                     bFirstTime = False
                 End If
                 bSkipIndex = False
@@ -314,11 +320,11 @@ Public Class CSystemSTOC
                 '   Generate an exit from a Short position if appropriate
                 '   Create a new position on the other side if we are already
                 '   positioned on another side
-                If lCurrSignal = enuSignals.SHORT Or bFirstTime Then
+                If lCurrSignal = enuSignals.enuSignalsShort Or bFirstTime Then
                     ' Mirror of the long exit. An up-cross of flevel2 while short, or as the first
                     ' such cross, goes flat and arms SHORT.
                     lCurrSignal = 0
-                    bNewSignal(enuSignals.SHORT) = True
+                    bNewSignal(enuSignals.enuSignalsShort) = True
                     bFirstTime = False
                 End If
                 bSkipIndex = False

@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemSTOD
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Stochastic Divergence", "STOD", "Signals where the close and the stochastic %K diverge at the %K's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(5, New String() {"K Periods", "D Periods", "Signal Periods", "Left Bars", "Right Bars"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 3, 3, 50, 50})
+        InitializeDisplaySettings(3, New String() {"%K", "%D", "Divergence"})
+    End Sub
 
     ''' <summary>
     ''' Only the first three parameters count here; lLeftBars and lRightBars add no bars. For
@@ -144,7 +150,7 @@ Public Class CSystemSTOD
             afLevels(1) = fMax
             asLevelText(1) = ""
             'scale graph and draw lines
-            oPlot.PlotFullScaleCustom(2, afLevels, asLevelText, afTickFut, afMax, True, oPlot.Palette(enuPCDPalette.PCDPALETTE_LINES))
+            oPlot.PlotFullScaleCustom(2, afLevels, asLevelText, afTickFut, afMax, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             'plot indicators
             oPlot.PlotFullIndicator(lStartRec + lStart, lEndRec, _
                 afK, Me.manLineColor(0), Me.manLineStyle(0), _

@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemSTOM
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Stochastic %D Moving Average Crossover", "STOM", "Long when %K crosses above %D below the clear level, short when it crosses below %D above the overbought level.")
+        InitializeSystem(enuSystemClass.enuSystemClassMovingAverage)
+        InitializeParameters(5, New String() {"K Periods", "D Periods", "Signal Periods", "Clear Level", "Overbought Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 3, 3, 20, 80})
+        InitializeDisplaySettings(2, New String() {"%D", "%K"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -117,7 +123,7 @@ Public Class CSystemSTOM
             afLevels(0) = fClearM
             asLevelText(1) = Format(fOverboughtM, "0")
             afLevels(1) = fOverboughtM
-            oPlot.PlotFullScaleCustom(2, afLevels, asLevelText, afTickFut, afMax, True, oPlot.Palette(enuPCDPalette.PCDPALETTE_LINES))
+            oPlot.PlotFullScaleCustom(2, afLevels, asLevelText, afTickFut, afMax, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             oPlot.PlotFullIndicator(lStartRec + lStart, lEndRec, _
                 afD, Me.manLineColor(0), Me.manLineStyle(0), _
                 Me.manLineWidth(0), afTickFut, afMax)
@@ -162,14 +168,14 @@ Public Class CSystemSTOM
                     (afDataK(i - 1) < afDataD(i - 1)) Then
                 If CalcCrossLevel(afDataK, afDataD, i) < fLevel1 Then
                     'Buy
-                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.Buy, i, afDataK(i), ZenveLor.enuPCDChartZone.PCDCHARTZONE_DEFAULT)
+                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, i, afDataK(i), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             ElseIf (afDataK(i - 1) > flevel2) And _
                     (afDataK(i) <= afDataD(i)) And _
                     (afDataK(i - 1) > afDataD(i - 1)) Then
                 If CalcCrossLevel(afDataK, afDataD, i) > flevel2 Then
                     'Sell
-                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.Sell, i, afDataK(i), ZenveLor.enuPCDChartZone.PCDCHARTZONE_DEFAULT)
+                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, i, afDataK(i), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             End If
             i += 1

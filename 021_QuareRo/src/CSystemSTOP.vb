@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemSTOP
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Stochastic Peak", "STOP", "Long when the stochastic turns up below the low level, short when it turns down above the high level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(5, New String() {"K Periods", "K Smoothing", "D Periods", "Low Level", "High Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 3, 3, 20, 80})
+        InitializeDisplaySettings(2, New String() {"%K", "%D"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -174,12 +180,12 @@ Public Class CSystemSTOP
             ' The same afPlotDataY and afPlotDataX arrays go to the scale, both lines and the
             ' signals, so everything is drawn against one scale.
             oPlot.PlotFullScaleCustom( _
-            enuPCDScaleLabel.SCALELABEL_BASELINE, _
+            2, _
             afPlotData, _
             asLabel, _
             afPlotDataY, _
             afPlotDataX, True, _
-            oPlot.Palette(enuPCDPalette.PCD_NSPALETTE_PLOTAREA))
+            oPlot.Palette(enuPCDPalette.enuPalScale))
             ' ****************************************************************************
             '   Plot the STOP
             ' ****************************************************************************

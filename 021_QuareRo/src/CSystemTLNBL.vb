@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTLNBL
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Long-Term Trend Line Break", "TLNBL", "Short when the close breaks a rising 64-bar trend line by more than the percent, long when it breaks a falling one.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Break %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -89,7 +95,7 @@ Public Class CSystemTLNBL
         ' and in the lookback (32, 16). Ranges with lEndRec below lStartRec + 64 exit without
         ' signals. For example, from record 0 at least 65 records are needed, and the scan begins
         ' at lStartRec + 64.
-        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.BREAKSIGLONG
+        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.enuTermLong
         ' ****************************************************************************
         ' Make sure that this is a valid request
         ' ****************************************************************************

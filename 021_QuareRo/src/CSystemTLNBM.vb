@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTLNBM
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Medium-Term Trend Line Break", "TLNBM", "Short when the close breaks a rising 32-bar trend line by more than the percent, long when it breaks a falling one.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Break %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -88,7 +94,7 @@ Public Class CSystemTLNBM
         ' and in the lookback (64, 16). Ranges with lEndRec below lStartRec + 32 exit without
         ' signals. For example, from record 0 at least 33 records are needed, and the scan begins
         ' at lStartRec + 32.
-        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.BREAKSIGMED
+        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.enuTermMedium
         ' ****************************************************************************
         ' Make sure that this is a valid request
         ' ****************************************************************************

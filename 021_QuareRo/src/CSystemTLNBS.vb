@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTLNBS
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Short-Term Trend Line Break", "TLNBS", "Short when the close breaks a rising 16-bar trend line by more than the percent, long when it breaks a falling one.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Break %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -88,7 +94,7 @@ Public Class CSystemTLNBS
         ' here and in the lookback (64, 32). Ranges with lEndRec below lStartRec + 16 exit without
         ' signals. For example, from record 0 at least 17 records are needed, and the scan begins
         ' at lStartRec + 16.
-        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.BREAKSIGSHORT
+        Dim lTerminateBreakOn As ZenveLor.enuTerm = ZenveLor.enuTerm.enuTermShort
         ' ****************************************************************************
         ' Make sure that this is a valid request
         ' ****************************************************************************

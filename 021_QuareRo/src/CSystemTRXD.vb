@@ -9,6 +9,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTRXD
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Trix Divergence", "TRXD", "Signals where the close and the trix diverge at the trix's zigzag peaks and valleys.")
+	    InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+	    InitializeParameters(3, New String() {"Smoothing", "Fast Average", "Slow Average"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {12, 50, 50})
+	    InitializeDisplaySettings(2, New String() {"Trix", "Divergence"})
+	End Sub
 	
 	Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
@@ -94,7 +100,7 @@ Public Class CSystemTRXD
 
             ' Only two scale entries, trough then peak, are passed, so the third element of
             ' afTrix2 is not used.
-            Call oPlot.PlotFullScaleCustom(2, afTrix2, asParamsTrix, afTrix1, afTrix1, True, oPlot.Palette(enuPCDPalette.enuPCDPalette2))
+            Call oPlot.PlotFullScaleCustom(2, afTrix2, asParamsTrix, afTrix1, afTrix1, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             'CHANGE March-09-2006, the plotting range, lastrec, makes no sense
             Call oPlot.PlotFullIndicator(lStartRec + nStartIndex, lEndRec, afTrix1, manLineColor(0), manLineStyle(0), manLineWidth(0), afTrix1, afTrix1)
             Call oPlot.PlotFullSignals(oSignals, afTrix1, afTrix1)

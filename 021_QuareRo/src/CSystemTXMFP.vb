@@ -10,6 +10,11 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTXMFP
 	Inherits CSystemBase
+	Public Sub New()
+	    InitializeDescription("Trix-Momentum Fibonacci Peak", "TXMFP", "Averages the trix momentum of 8, 13 and 21 periods and signals its turns on either side of zero.")
+	    InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+	    InitializeDisplaySettings(1, New String() {"Trix Momentum Average"})
+	End Sub
 	
 	Public Overrides ReadOnly Property AdvisorText() As String
 		Get
@@ -109,7 +114,7 @@ Public Class CSystemTXMFP
             afScale(2) = sngPeak
             asParamsTrix(2) = ""
 
-            Call oPlot.PlotFullScaleCustom(3, afScale, asParamsTrix, afAvg, afAvg, True, oPlot.Palette(enuPCDPalette.enuPCDPalette2))
+            Call oPlot.PlotFullScaleCustom(3, afScale, asParamsTrix, afAvg, afAvg, True, oPlot.Palette(enuPCDPalette.enuPalScale))
             'CHANGE March-09-2006, the plotting range, lastrec, makes no sense
             Call oPlot.PlotFullIndicator(lStartRec + i, lEndRec, afAvg, manLineColor(0), manLineStyle(0), manLineWidth(0), afAvg, afAvg)
             Call oPlot.PlotFullSignals(oSignals, afAvg, afAvg)
@@ -132,11 +137,11 @@ Public Class CSystemTXMFP
                 skipnext = False
             ElseIf lastpos <> 1 AndAlso afAvg(i - 1) < 0.0# AndAlso afAvg(i) > afAvg(i - 1) Then
                 skipnext = True
-                Call oSignals.AddSignalToPlot(enuSignals.enuBUY, i, afAvg(i), enuPCDChartZone.enuPCDChartZoneArray3)
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afAvg(i), enuPCDChartZone.enuChartZoneSystemPlot)
                 lastpos = 1
             ElseIf lastpos <> -1 AndAlso afAvg(i - 1) > 0.0# AndAlso afAvg(i) < afAvg(i - 1) Then
                 skipnext = True
-                Call oSignals.AddSignalToPlot(enuSignals.enuSELL, i, afAvg(i), enuPCDChartZone.enuPCDChartZoneArray3)
+                Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afAvg(i), enuPCDChartZone.enuChartZoneSystemPlot)
                 lastpos = -1
             End If
         Next i

@@ -11,6 +11,12 @@ Imports ZenveLor.enuSignals
 ''' </summary>
 Public Class CSystemTXMP
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Trix-Momentum Peak", "TXMP", "Long when the trix turns up below zero, short when it turns down above zero.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {9})
+        InitializeDisplaySettings(1, New String() {"Trix"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -116,7 +122,7 @@ Public Class CSystemTXMP
                     'Buy Signal
                     If lLastSignal <> 1 Then
                         bDone = True
-                        oSignals.AddSignalToPlot(enuSignals.BuySignal, lCtr, afTrix(lCtr))
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCtr, afTrix(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
                         lLastSignal = 1
                     End If
                 ElseIf (fOldValue > 0) AndAlso (afTrix(lCtr) < fOldValue) AndAlso _
@@ -124,7 +130,7 @@ Public Class CSystemTXMP
                     'Sell signal
                     If lLastSignal <> -1 Then
                         bDone = True
-                        oSignals.AddSignalToPlot(enuSignals.SellSignal, lCtr, afTrix(lCtr))
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lCtr, afTrix(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
                         lLastSignal = -1
                     End If
                 End If
@@ -154,7 +160,7 @@ NextCtr:
                 asParm(1) = ""
                 afParm(2) = fMax
                 asParm(2) = ""
-                oPlot.PlotFullScaleCustom(3, afParm, asParm, afTrix, afTrix, True, oPlot.Palette(enuPCDPalette.IndicatorPalette))
+                oPlot.PlotFullScaleCustom(3, afParm, asParm, afTrix, afTrix, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, _
                                         afTrix, manLineColor(0), manLineStyle(0), manLineWidth(0), _

@@ -11,6 +11,12 @@ Imports ZenveLor.enuSignals
 ''' </summary>
 Public Class CSystemVAPB
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Volume Accumulation Bonanza", "VAPB", "Signals when the volume accumulation goes beyond plus or minus 50.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Periods", "Days"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {14, 5})
+        InitializeDisplaySettings(1, New String() {"Volume Accumulation"})
+    End Sub
 
     ''' <summary>
     ''' This single constant sets both the signal thresholds and the fixed reference lines on the
@@ -146,7 +152,7 @@ Public Class CSystemVAPB
                 End If
 
                 ' The count of 5 must match the afParm entries set above.
-                oPlot.PlotFullScaleCustom(5, afParm, asParm, afMinBase, afMaxBase, True, oPlot.Palette(enuPCDPalette.IndicatorPalette))
+                oPlot.PlotFullScaleCustom(5, afParm, asParm, afMinBase, afMaxBase, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 oPlot.PlotFullIndicator(lStartRec + lPeriods, lEndRec, afVAPB, manLineColor(0), manLineStyle(0), manLineWidth(0), afMinBase, afMaxBase)
 
@@ -179,12 +185,12 @@ Public Class CSystemVAPB
         For lCtr As Integer = lStartRec + lPeriods To lEndRec
             If afVAPB(lCtr) > BONANZA_VAL Then
                 If lLastBuy > lDays Then
-                    oSignals.AddSignalToPlot(enuSignals.BuySignal, lCtr, afVAPB(lCtr))
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCtr, afVAPB(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
                 lLastBuy = 0
             ElseIf afVAPB(lCtr) < -BONANZA_VAL Then
                 If lLastSell > lDays Then
-                    oSignals.AddSignalToPlot(enuSignals.SellSignal, lCtr, afVAPB(lCtr))
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lCtr, afVAPB(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
                 lLastSell = 0
             End If

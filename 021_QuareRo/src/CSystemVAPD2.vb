@@ -11,6 +11,12 @@ Imports ZenveLor.enuSignals
 ''' </summary>
 Public Class CSystemVAPD2
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Volume Accumulation Divergence", "VAPD2", "Signals where the close and the volume accumulation diverge at its zigzag peaks and troughs.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(3, New String() {"Periods", "Build Limit", "Average Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 50, 50})
+        InitializeDisplaySettings(2, New String() {"Volume Accumulation", "Divergence"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const sPROC As String = "WarmupPeriod"
@@ -135,7 +141,7 @@ Public Class CSystemVAPD2
                 asParm(1) = ""
 
                 oPlot.PlotFullScaleCustom(2, afParm, asParm, afVAPB, afVAPB, True, _
-                                            oPlot.Palette(enuPCDPalette.IndicatorPalette))
+                                            oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 oPlot.PlotFullIndicator(lStartRec + lStartIndex, lEndRec, _
                                         afVAPB, manLineColor(0), manLineStyle(0), manLineWidth(0), _

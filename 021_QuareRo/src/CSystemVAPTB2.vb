@@ -11,6 +11,12 @@ Imports ZenveLor.enuSignals
 ''' </summary>
 Public Class CSystemVAPTB2
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Volume Accumulation Deviation Band", "VAPTB2", "Signals when the volume accumulation crosses zero on a bar whose range straddles a deviation band around the moving average of the close.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(3, New String() {"MA Periods", "Deviations", "Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {20, 2, 14})
+        InitializeDisplaySettings(4, New String() {"Average", "Upper Band", "Lower Band", "Volume Accumulation"})
+    End Sub
 
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const sPROC As String = "WarmupPeriod"
@@ -142,7 +148,7 @@ Public Class CSystemVAPTB2
                 lStartIndex = GetStartIndex(afDeviLow)
                 oPlot.PlotPriceIndicator(lStartRec + lStartIndex, lEndRec, afDeviLow, manLineColor(2), manLineStyle(2), manLineWidth(2))
 
-                oPlot.PlotFullScaleCustom(3, afParm, asParm, afVAPB, afVAPB, True, oPlot.Palette(enuPCDPalette.IndicatorPalette))
+                oPlot.PlotFullScaleCustom(3, afParm, asParm, afVAPB, afVAPB, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 ' lStartIndex was reused for the band arrays, so it is recomputed for afVAPB.
                 lStartIndex = GetStartIndex(afVAPB)
@@ -221,15 +227,15 @@ Public Class CSystemVAPTB2
             If afVAPDest(lCtr) > 0 AndAlso afVAPDest(lCtr - 1) <= 0 AndAlso _
                         afLow(lCtr) < afDest4(lCtr) AndAlso afHigh(lCtr) > afDest4(lCtr) Then
                 'Buy signal
-                oSignals.AddSignalToPlot(enuSignals.BuySignal, lCtr, afVAPDest(lCtr))
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCtr, afVAPDest(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
                 ' Each signal is recorded twice: as a plotted marker at the indicator value and as
                 ' a plain signal.
-                oSignals.AddSignal(enuSignals.BuySignal, lCtr)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lCtr)
             ElseIf afVAPDest(lCtr) < 0 AndAlso afVAPDest(lCtr - 1) >= 0 AndAlso _
                         afLow(lCtr) < afDest3(lCtr) AndAlso afHigh(lCtr) > afDest3(lCtr) Then
                 'Sell Signal
-                oSignals.AddSignalToPlot(enuSignals.SellSignal, lCtr, afVAPDest(lCtr))
-                oSignals.AddSignal(enuSignals.SellSignal, lCtr)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lCtr, afVAPDest(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lCtr)
             End If
         Next lCtr
 

@@ -6,6 +6,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemVOLC
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Volume Reversal", "VOLC", "Signals a reversal when a volume surge on a price move is followed by days of falling volume with price moving the other way.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(3, New String() {"Tolerance %", "Days", "Average Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {40, 5, 20})
+        InitializeDisplaySettings(1, New String() {"Volume"})
+    End Sub
 
     'Return the warmup period for this style of system
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
@@ -190,9 +196,9 @@ Public Class CSystemVOLC
                             If lCount = 1 Then
                                 ' lCount 1 means price rose on the surge and then fell, hence
                                 ' Sell. The mark sits on the last run day.
-                                oSignals.AddSignalToPlot(enuSignals.Sell, lS - 1, afAverage(lS - 1), enuPCDChartZone.Volume)
+                                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lS - 1, afAverage(lS - 1), enuPCDChartZone.enuChartZoneVolumePlot)
                             Else
-                                oSignals.AddSignalToPlot(enuSignals.Buy, lS - 1, afAverage(lS - 1), enuPCDChartZone.Volume)
+                                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lS - 1, afAverage(lS - 1), enuPCDChartZone.enuChartZoneVolumePlot)
                             End If
 
                             'plot

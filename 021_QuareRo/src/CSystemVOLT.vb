@@ -6,6 +6,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemVOLT
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Volume Trend", "VOLT", "Signals when, after a peak or valley in the close, price keeps moving away from it on rising volume for enough days.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(3, New String() {"Tolerance %", "Days", "Average Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {30, 3, 20})
+        InitializeDisplaySettings(1, New String() {"Volume"})
+    End Sub
 
     'Return the warmup period for this style of system
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
@@ -171,8 +177,8 @@ Public Class CSystemVOLT
                         If lSignal >= lTSB Then
                             ' Sell fires on the lTSB-th qualifying day and disarms, so each peak
                             ' gives at most one signal.
-                            oSignals.AddSignalToPlot(enuSignals.Sell, lLastSignal, _
-                                                     afAverage(lLastSignal), enuPCDChartZone.Volume)
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lLastSignal, _
+                                                     afAverage(lLastSignal), enuPCDChartZone.enuChartZoneVolumePlot)
                             bUp = False
                             'PLOT
                             If bPlot Then
@@ -199,8 +205,8 @@ Public Class CSystemVOLT
                         ' Buy uses > rather than >=, so it needs lTSB + 1 qualifying days. With
                         ' lTSB 2 a sell fires on the 2nd day and a buy on the 3rd.
                         If lSignal > lTSB Then
-                            oSignals.AddSignalToPlot(enuSignals.Buy, lLastSignal, _
-                                                     afAverage(lLastSignal), enuPCDChartZone.Volume)
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lLastSignal, _
+                                                     afAverage(lLastSignal), enuPCDChartZone.enuChartZoneVolumePlot)
                             bDown = False
                             'PLOT
                             If bPlot Then

@@ -6,6 +6,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemVTYB
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Volatility Breakout", "VTYB", "Long on each bar whose close reaches the upper volatility trigger, short on each bar reaching the lower one.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(2, New String() {"Periods", "Range"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {10, 1})
+        InitializeDisplaySettings(2, New String() {"Buy Trigger", "Sell Trigger"})
+    End Sub
 
     'Return the warmup period for this style of system
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
@@ -132,9 +138,9 @@ Public Class CSystemVTYB
             If afClose(lR) >= afDest1(lR) Then
                 ' Buy is tested first, so a bar meeting both triggers records only a buy. The mark
                 ' sits at the trigger level in the price zone.
-                oSignals.AddSignalToPlot(enuSignals.Buy, lR, afDest1(lR), enuPCDChartZone.Data)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lR, afDest1(lR), enuPCDChartZone.enuChartZonePricePlot)
             ElseIf afClose(lR) <= afDest2(lR) Then
-                oSignals.AddSignalToPlot(enuSignals.Sell, lR, afDest2(lR), enuPCDChartZone.Data)
+                oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lR, afDest2(lR), enuPCDChartZone.enuChartZonePricePlot)
             End If
         Next lR
 

@@ -6,6 +6,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemWLRD
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Williams %R Divergence", "WLRD", "Signals where the close and Williams %R diverge at the %R's zigzag peaks and valleys.")
+        InitializeSystem(enuSystemClass.enuSystemClassDivergence)
+        InitializeParameters(3, New String() {"Periods", "Tolerance", "Min Oscillator Range"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 50, 50})
+        InitializeDisplaySettings(2, New String() {"%R", "Divergence"})
+    End Sub
 
     'Return the warmup period for this style of system
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
@@ -141,7 +147,7 @@ Public Class CSystemWLRD
             '' PLOT THE ARRAYS
             oPlot.PlotFullScaleCustom(2, afTrack1, aiTrack2, _
                                          afLo, afHi, True, _
-                                         oPlot.Palette(enuPCDPalette.CPPalID))
+                                         oPlot.Palette(enuPCDPalette.enuPalScale))
 
             ' The %R line also starts after the warm-up.
             oPlot.PlotFullIndicator(lStartRec + lWMPD, lEndRec, afWLR, _

@@ -6,6 +6,12 @@ Imports ZenveLor
 
 Public Class CSystemWLRP
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Williams %R Peak", "WLRP", "Long when Williams %R turns up below minus the bear level, short when it turns down above minus the bull level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"Periods", "Bull Level", "Bear Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 20, 80})
+        InitializeDisplaySettings(1, New String() {"%R"})
+    End Sub
 '---------------------------------------------------------------------------------------
 ' Procedure : AdvisorText
 ' DateTime  : 05/21/2002
@@ -90,12 +96,12 @@ Dim lPeriod As Integer
             ' Trough rule: the previous bar is below the lower level and no higher than the bar
             ' before it, and the current bar rises. The signal lands on the bar after the trough.
             ' Its value is shifted by 100 to match the plotted scale.
-            oSignals.AddSignalToPlot(enuSignals.LongEntryPeak, lX, 100 + afWR(lX - 1), enuPCDChartZone.czDefault)
+            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lX, 100 + afWR(lX - 1), enuPCDChartZone.enuChartZoneSystemPlot)
         '--- Bearish signals always come from the top down.
         ElseIf (afWR(lX - 1) > fMaxBull) AndAlso (afWR(lX) < afWR(lX - 1)) AndAlso (afWR(lX - 1) >= afWR(lX - 2)) Then
             ' Peak rule, mirrored above the upper level. Because of ElseIf, a bar gets at most one
             ' signal.
-            oSignals.AddSignalToPlot(enuSignals.ShortEntryPeak, lX, 100 + afWR(lX - 1), enuPCDChartZone.czDefault)
+            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lX, 100 + afWR(lX - 1), enuPCDChartZone.enuChartZoneSystemPlot)
         End If
     Next lX
     
@@ -118,7 +124,7 @@ Dim lPeriod As Integer
         Next lQ
         
         ' The count of 2 matches the two-element scale arrays.
-        oPlot.PlotFullScaleCustom(2, afScaleVals, asScaleTexts, afWR, afWR, True, oPlot.Palette(enuPCDPalette.palLTGrayWB))
+        oPlot.PlotFullScaleCustom(2, afScaleVals, asScaleTexts, afWR, afWR, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
         oPlot.PlotFullIndicator(lStartRec + lX, lEndRec, afWR, manLineColor(0), manLineStyle(0), manLineWidth(0), afWR, afWR)
         
@@ -129,6 +135,12 @@ End Class
 
 Public Class CSystemWLRC
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Williams %R Crossover", "WLRC", "Signals when Williams %R crosses minus the bull or bear level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(3, New String() {"Periods", "Bull Level", "Bear Level"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 20, 80})
+        InitializeDisplaySettings(1, New String() {"%R"})
+    End Sub
 '---------------------------------------------------------------------------------------
 ' Procedure : WarmupPeriod
 ' Purpose   : Identify the minimum number of data points before we can create signals
@@ -197,10 +209,10 @@ Dim lPeriod As Integer
         If (afWR(lX - 1) > fMaxBull) AndAlso (afWR(lX) <= fMaxBull) Then
             ' The marker sits at the previous bar's raw value, since this chart is not shifted by
             ' 100.
-            oSignals.AddSignalToPlot(enuSignals.ShortEntryCross, lX, afWR(lX - 1), enuPCDChartZone.czDefault)
+            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lX, afWR(lX - 1), enuPCDChartZone.enuChartZoneSystemPlot)
         ElseIf (afWR(lX - 1) < fMaxBear) AndAlso (afWR(lX) >= fMaxBear) Then
             ' A rise from below the lower level to at or above it.
-            oSignals.AddSignalToPlot(enuSignals.LongEntryCross, lX, afWR(lX - 1), enuPCDChartZone.czDefault)
+            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lX, afWR(lX - 1), enuPCDChartZone.enuChartZoneSystemPlot)
         End If
     Next lX
     If bPlot = True Then
@@ -209,7 +221,7 @@ Dim lPeriod As Integer
         asScaleTexts(0) = "-20"
         afScaleVals(1) = -20
         asScaleTexts(1) = "-80"
-        oPlot.PlotFullScaleCustom(2, afScaleVals, asScaleTexts, afWR, afWR, False, oPlot.Palette(enuPCDPalette.palLTGrayWB))
+        oPlot.PlotFullScaleCustom(2, afScaleVals, asScaleTexts, afWR, afWR, False, oPlot.Palette(enuPCDPalette.enuPalScale))
         ' Drawing starts at the first bar the signal loop reads, lStartRec + lPeriod - 1.
         oPlot.PlotFullIndicator(lStartRec + lPeriod - 1, lEndRec, afWR, manLineColor(0), manLineStyle(0), manLineWidth(0), afWR, afWR)
         oPlot.PlotFullSignals(oSignals, afWR, afWR)

@@ -4,6 +4,12 @@ Option Explicit On
 
 Public Class CSystemCHAP
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Chaikin Level Peak", "CHAP", "Long when the Chaikin oscillator turns up below minus the level, short when it turns down above the level.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(1, New String() {"Level"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1000})
+        InitializeDisplaySettings(1, New String() {"Chaikin Oscillator"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -117,7 +123,7 @@ Public Class CSystemCHAP
             asLabels(4) = ""
 
             With oPlot
-                .PlotFullScaleCustom(5, afIndicators, asLabels, afChaikinOsc, afChaikinOsc, True, .Palette(ZenveLor.enuPCDPalette.PCDPAL_LIGHT))
+                .PlotFullScaleCustom(5, afIndicators, asLabels, afChaikinOsc, afChaikinOsc, True, .Palette(ZenveLor.enuPCDPalette.enuPalScale))
                 ' The indicator line is drawn only over lStartRec to lEndRec, using the first
                 ' configured line color, style and width.
                 .PlotFullIndicator(lStartRec, lEndRec, afChaikinOsc, manLineColor(0), manLineStyle(0), manLineWidth(0), afChaikinOsc, afChaikinOsc)
@@ -157,7 +163,7 @@ Public Class CSystemCHAP
             If ((bWaitingForExit = False) AndAlso (bPeakedHigh <> 0) AndAlso (fPrevInd < fLevel1) AndAlso (afDest(i) > fPrevInd)) Then
                 bSignalGiven = True
                 ' The signal is placed at the oscillator value of the bar that turned.
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.BUY, i, afDest(i), ZenveLor.enuPCDChartZone.PCDZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, i, afDest(i), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lPrevSignal = 1
                 ' After a buy the buy side is disarmed and the sell side armed, so signals
                 ' alternate unless a new level crossing re-arms the same side.
@@ -165,7 +171,7 @@ Public Class CSystemCHAP
                 bPeakedLow = True
             ElseIf ((bWaitingForExit = False) AndAlso (bPeakedLow <> 0) AndAlso (fPrevInd > fLevel2) AndAlso (afDest(i) < fPrevInd)) Then
                 bSignalGiven = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.SELL, i, afDest(i), ZenveLor.enuPCDChartZone.PCDZONE_DEFAULT)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, i, afDest(i), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lPrevSignal = 2
                 bPeakedHigh = True
                 bPeakedLow = False
@@ -203,6 +209,11 @@ Public Class CSystemCHAP
 End Class
 Public Class CSystemCNBH
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Belt Hold Candle Pattern", "CNBH", "Long on a bullish belt hold after a fall, short on a bearish belt hold after a rise.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(1, New String() {"Pattern"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -256,6 +267,11 @@ Public Class CSystemCNBH
 End Class
 Public Class CSystemCNCA
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Counter Attack Candle Pattern", "CNCA", "Long on a bullish counterattack line, short on a bearish one.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -333,13 +349,13 @@ Public Class CSystemCNCA
             If (fBodyLen1 < 0 AndAlso fBodyLen0 > 0 AndAlso System.Math.Abs(afCLOSE(lRec) - afCLOSE(lRec - 1)) < fBodyLen0 / 8 AndAlso fBodyLen0 > System.Math.Abs(fBodyLen1)) Then
                 ' Example: a body of 8 allows closes to differ by less than 1. With a previous
                 ' body of -5 this bar gives a buy, since 8 exceeds 5.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.BUY, lRec)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, lRec)
                 'Bearish Counterattack Line
                 'fBodyLen1: positive, fBodyLen0: negative and larger
             ElseIf (fBodyLen1 > 0 AndAlso fBodyLen0 < 0 AndAlso System.Math.Abs(afCLOSE(lRec) - afCLOSE(lRec - 1)) < System.Math.Abs(fBodyLen0) / 8 AndAlso System.Math.Abs(fBodyLen0) > fBodyLen1) Then
                 ' The body signs are the reverse of the buy case, so a bar can give at most one
                 ' signal.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.SELL, lRec)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, lRec)
             End If
         Next
     End Sub
@@ -347,6 +363,11 @@ Public Class CSystemCNCA
 End Class
 Public Class CSystemCNDS
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Doji Star Candle Pattern", "CNDS", "Long on a bullish doji star after a fall, short on a bearish doji star after a rise.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(1, New String() {"Pattern"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -397,6 +418,11 @@ Public Class CSystemCNDS
 End Class
 Public Class CSystemCNEL
     Inherits ZenveLor.CSystemBase
+    Public Sub New()
+        InitializeDescription("Engulfing Lines Candle Pattern", "CNEL", "Long on a bullish engulfing line, short on a bearish one.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeDisplaySettings(0)
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -454,12 +480,12 @@ Public Class CSystemCNEL
             If (afCLOSE(lRec) > afOPEN(lRec) AndAlso afOPEN(lRec - 1) > afCLOSE(lRec - 1) AndAlso afOPEN(lRec - 1) < afCLOSE(lRec) AndAlso afCLOSE(lRec - 1) > afOPEN(lRec)) Then
                 ' The bar's up body must strictly cover the previous down body. Example: previous
                 ' open 10, close 9; this open 8.5, close 10.5 gives a buy.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.BUY, lRec)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, lRec)
                 'Bearish Engulfing Lines Signal Conditions
             ElseIf (afCLOSE(lRec) < afOPEN(lRec) AndAlso afOPEN(lRec - 1) < afCLOSE(lRec - 1) AndAlso afOPEN(lRec - 1) > afCLOSE(lRec) AndAlso afCLOSE(lRec - 1) < afOPEN(lRec)) Then
                 ' All comparisons are strict, so bodies sharing an open or close level, or doji
                 ' bars with open equal to close, never signal.
-                Call oSignals.AddSignal(ZenveLor.enuSignals.SELL, lRec)
+                Call oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, lRec)
             End If
         Next
 

@@ -10,6 +10,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemTLNRL
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Long-Term Trend Line Reversal", "TLNRL", "Long when price touches a rising 64-bar trend line within the tolerance and turns up, short when it touches a falling one and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Tolerance %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -70,7 +76,7 @@ Public Class CSystemTLNRL
         ' unrounded.
         lLookBack = mafParamValue(0)
         bCounterTrend = False
-        lTerm = enuTerm.LONG_TERM
+        lTerm = enuTerm.enuTermLong
 
         ' Signals start 64 records past lStartRec. Example: lStartRec 0, lEndRec 100 covers
         ' records 64 to 100, while lEndRec 63 skips the call.
@@ -87,6 +93,12 @@ End Class
 ''' </summary>
 Public Class CSystemTLNRM
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Medium-Term Trend Line Reversal", "TLNRM", "Long when price touches a rising 32-bar trend line within the tolerance and turns up, short when it touches a falling one and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Tolerance %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -141,7 +153,7 @@ Public Class CSystemTLNRM
 
         lLookBack = mafParamValue(0)
         bCounterTrend = False
-        lTerm = enuTerm.MEDIUM_TERM
+        lTerm = enuTerm.enuTermMedium
 
         ' Example: lStartRec 0, lEndRec 100 covers records 32 to 100. A range of 32 or fewer
         ' records skips the call.
@@ -158,6 +170,12 @@ End Class
 ''' </summary>
 Public Class CSystemTLNRS
     Inherits CSystemBase
+    Public Sub New()
+        InitializeDescription("Short-Term Trend Line Reversal", "TLNRS", "Long when price touches a rising 16-bar trend line within the tolerance and turns up, short when it touches a falling one and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(1, New String() {"Tolerance %"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {1})
+        InitializeDisplaySettings(2, New String() {"Support Line", "Resistance Line"})
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -210,7 +228,7 @@ Public Class CSystemTLNRS
 
         lLookBack = mafParamValue(0)
         bCounterTrend = False
-        lTerm = enuTerm.SHORT_TERM
+        lTerm = enuTerm.enuTermShort
 
         ' Example: lStartRec 0, lEndRec 100 covers records 16 to 100. A range of 16 or fewer
         ' records skips the call.

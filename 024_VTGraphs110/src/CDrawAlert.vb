@@ -82,10 +82,10 @@ Public Class CDrawAlert
         Try
             With moSettings
                 Select Case nPropId
-                    Case enuPCDPropId.lLineStyle : GetProperties = .lLineStyle
-                    Case enuPCDPropId.lLineWidth : GetProperties = .lLineWidth
-                    Case enuPCDPropId.lBackColor : GetProperties = .lColor
-                    Case enuPCDPropId.lX1
+                    Case enuTrendlineProp.enuLinePropStyle : GetProperties = .lLineStyle
+                    Case enuTrendlineProp.enuLinePropWidth : GetProperties = .lLineWidth
+                    Case enuTrendlineProp.enuLinePropColor : GetProperties = .lColor
+                    Case enuTrendlineProp.enuLinePropDate1
                         If moDP IsNot Nothing Then
                             ' Without a data source X reads as the current time, and SetProperties
                             ' ignores written X values.
@@ -93,23 +93,23 @@ Public Class CDrawAlert
                         Else
                             GetProperties = Now()
                         End If
-                    Case enuPCDPropId.lX2
+                    Case enuTrendlineProp.enuLinePropDate2
                         If moDP IsNot Nothing Then
                             GetProperties = ConvertTBOToDate(mfX2, moDP, .bShowAcrossTimeframes, DirectCast(.nPeriod, enuPeriodicity), .nCompression)
                         Else
                             GetProperties = Now()
                         End If
-                    Case enuPCDPropId.lY1 : GetProperties = mfY1
-                    Case enuPCDPropId.lY2 : GetProperties = mfY2
-                    Case enuPCDPropId.lTag : GetProperties = .lTag
-                    Case enuPCDPropId.lEnabled : GetProperties = .bEnabled
+                    Case enuTrendlineProp.enuLinePropPrice1 : GetProperties = mfY1
+                    Case enuTrendlineProp.enuLinePropPrice2 : GetProperties = mfY2
+                    Case enuTrendlineProp.enuLinePropTag : GetProperties = .lTag
+                    Case enuTrendlineProp.enuLinePropAlertEnabled : GetProperties = .bEnabled
                     ' Always True; SetProperties ignores this id.
-                    Case enuPCDPropId.lType : GetProperties = True
-                    Case enuPCDPropId.lGraphSettingsID : GetProperties = .nChartZone
-                    Case enuPCDPropId.lGraphPeriodicity : GetProperties = .nPeriod
-                    Case enuPCDPropId.lGraphCompression : GetProperties = .nCompression
-                    Case enuPCDPropId.lGraphExchange : GetProperties = .sTPExchange
-                    Case enuPCDPropId.ldrwShowAcrossTimeframes : GetProperties = .bShowAcrossTimeframes
+                    Case enuTrendlineProp.enuLinePropAlert : GetProperties = True
+                    Case enuGraphProp.enuGraphPropChartZone : GetProperties = .nChartZone
+                    Case enuGraphProp.enuGraphPropDataPeriod : GetProperties = .nPeriod
+                    Case enuGraphProp.enuGraphPropDataCompression : GetProperties = .nCompression
+                    Case enuGraphProp.enuGraphTPExchange : GetProperties = .sTPExchange
+                    Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : GetProperties = .bShowAcrossTimeframes
                     Case Else
                         ' Unknown ids read as 0, and writes to unknown ids are ignored.
                         GetProperties = 0
@@ -125,23 +125,23 @@ Public Class CDrawAlert
         Try
             With moSettings
                 Select Case nPropID
-                    Case enuPCDPropId.lLineStyle : .lLineStyle = CInt(Value)
-                    Case enuPCDPropId.lLineWidth : .lLineWidth = CInt(Value)
-                    Case enuPCDPropId.lBackColor : .lColor = CInt(Value)
-                    Case enuPCDPropId.lX1
+                    Case enuTrendlineProp.enuLinePropStyle : .lLineStyle = CInt(Value)
+                    Case enuTrendlineProp.enuLinePropWidth : .lLineWidth = CInt(Value)
+                    Case enuTrendlineProp.enuLinePropColor : .lColor = CInt(Value)
+                    Case enuTrendlineProp.enuLinePropDate1
                         If moDP IsNot Nothing Then mfX1 = ConvertDateToTBO(CDate(Value), moDP, .bShowAcrossTimeframes, CInt(.nPeriod), .nCompression)
-                    Case enuPCDPropId.lX2
+                    Case enuTrendlineProp.enuLinePropDate2
                         If moDP IsNot Nothing Then mfX2 = ConvertDateToTBO(CDate(Value), moDP, .bShowAcrossTimeframes, CInt(.nPeriod), .nCompression)
-                    Case enuPCDPropId.lY1 : mfY1 = CSng(Value)
-                    Case enuPCDPropId.lY2 : mfY2 = CSng(Value)
-                    Case enuPCDPropId.lTag : .lTag = CInt(Value)
-                    Case enuPCDPropId.lEnabled : .bEnabled = CBool(Value)
-                    Case enuPCDPropId.lType
-                    Case enuPCDPropId.lGraphSettingsID : .nChartZone = CType(Value, enuPCDChartZone)
-                    Case enuPCDPropId.lGraphPeriodicity : .nPeriod = CType(Value, enuPeriodicity)
-                    Case enuPCDPropId.lGraphCompression : .nCompression = CShort(Value)
-                    Case enuPCDPropId.lGraphExchange : .sTPExchange = CStr(Value)
-                    Case enuPCDPropId.lDrwShowAcrossTimeframes : .bShowAcrossTimeframes = CBool(Value)
+                    Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = CSng(Value)
+                    Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = CSng(Value)
+                    Case enuTrendlineProp.enuLinePropTag : .lTag = CInt(Value)
+                    Case enuTrendlineProp.enuLinePropAlertEnabled : .bEnabled = CBool(Value)
+                    Case enuTrendlineProp.enuLinePropAlert
+                    Case enuGraphProp.enuGraphPropChartZone : .nChartZone = CType(Value, enuPCDChartZone)
+                    Case enuGraphProp.enuGraphPropDataPeriod : .nPeriod = CType(Value, enuPeriodicity)
+                    Case enuGraphProp.enuGraphPropDataCompression : .nCompression = CShort(Value)
+                    Case enuGraphProp.enuGraphTPExchange : .sTPExchange = CStr(Value)
+                    Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : .bShowAcrossTimeframes = CBool(Value)
                 End Select
             End With
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -271,12 +271,12 @@ Public Class CDrawAlert
             ' A new alert takes the default style, stamps the data source's current timeframe and
             ' exchange, and waits for the first left press to place it.
             If Not mbRealLine Then
-                If moPCD.GetDefaultSettings(enuGraphType.enuAlert, abySettings) Then
+                If moPCD.GetDefaultSettings(enuGraphType.enuGraphTypeAlert, abySettings) Then
                     SetDefaultSettings(CType(abySettings, Byte()))
                 Else
                     ' Without stored defaults only the colour is set; style and width keep the
                     ' values CDrawSettingsAlert starts with.
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.lAlertColor)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphAlert)
                 End If
                 moSettings.nPeriod = moDP.Periodicity
                 moSettings.nCompression = moDP.Compression
@@ -333,17 +333,17 @@ Public Class CDrawAlert
             moPCD.DrawScale = mlScale
             ' Reverse mode while dragging and merge otherwise. The icon is drawn only when not
             ' dragging.
-            moPCD.DrawMode = CInt(IIf(mbMouseIn, enuPCDDrawMode.lReverse, enuPCDDrawMode.lMerge))
+            moPCD.DrawMode = CInt(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen))
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = CType(moSettings.lLineStyle, enuLineStyle)
             moPCD.LineWidth = CShort(moSettings.lLineWidth)
-            DrawTrendLine(enuGraphType.enuTrendLine, moPCD, fOri_X, fOri_Y, fWidth, fHeight, mfX1, mfY1, mfX2, mfY2, enuLineStyle.lLine, moSettings.lColor)
+            DrawTrendLine(enuGraphType.enuGraphTypeSegment, moPCD, fOri_X, fOri_Y, fWidth, fHeight, mfX1, mfY1, mfX2, mfY2, enuLineStyle.enuLineStyleSolid, moSettings.lColor)
             If Not mbMouseIn Then
                 ' The icon sits 3 device pixels right of point 1 and is 16 by 16 pixels. Enabled
                 ' and disabled use two different regions of mlAlertTexture.
                 fTmpX = Fix(moPCD.XUserToDev(mfX1, mlScale) + 3.0!)
                 fTmpY = Fix(moPCD.YUserToDev(mfY1, mlScale))
-                moPCD.DrawScale = CInt(enuPCDDrawScale.lDevice)
+                moPCD.DrawScale = CInt(0)
                 InitTexture(moPCD, mlAlertTexture)
                 If moSettings.bEnabled Then
                     moPCD.Texture(mlAlertTexture, -1, 1.0! / 64.0!, 1.0! / 64.0!, 33.0! / 64.0!, 33.0! / 64.0!, 0.0!, 0.0!, fTmpX, fTmpY, 16.0!, 16.0!)
@@ -351,7 +351,7 @@ Public Class CDrawAlert
                     moPCD.Texture(mlAlertTexture, -1, 33.0! / 64.0!, 1.0! / 64.0!, 64.0! / 64.0!, 33.0! / 64.0!, 0.0!, 0.0!, fTmpX, fTmpY, 16.0!, 16.0!)
                 End If
             End If
-            moPCD.DrawScale = CInt(enuPCDDrawScale.lDevice)
+            moPCD.DrawScale = CInt(0)
             moPCD.DrawMode = nMode
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -377,7 +377,7 @@ Public Class CDrawAlert
 
             ' Only the left button starts a drag; other buttons still return and set the
             ' selection.
-            If (nButton And enuMouseButtons.lLeft) Then
+            If (nButton And enuMouseButtons.enuLeftButton) Then
                 mfX1Orig = mfX1
                 mfX2Orig = mfX2
                 mfY1Orig = mfY1
@@ -416,7 +416,7 @@ Public Class CDrawAlert
             ' line moves.
             bMag = moPCD.PriceMagnet And (mnSelect = enuSelect.enuSelectPoint1 Or mnSelect = enuSelect.enuSelectPoint2)
             moPCD.PointDevToUser(fX, fY, fTmpX, fTmpY, bMag, mlScale)
-            moPCD.DrawScale = CInt(enuPCDDrawScale.lDevice)
+            moPCD.DrawScale = CInt(0)
             Select Case mnSelect
                 Case enuSelect.enuSelectPoint1 : mfX1 = fTmpX : mfY1 = fTmpY
                 Case enuSelect.enuSelectPoint2 : mfX2 = fTmpX : mfY2 = fTmpY
@@ -624,18 +624,18 @@ Public Class CDrawAlert
         nStyle = moPCD.LineStyle
         nWidth = moPCD.LineWidth
         lScale = moPCD.DrawScale
-        moPCD.DrawMode = CInt(IIf(mbMouseIn, enuPCDDrawMode.lReverse, enuPCDDrawMode.lMerge))
-        moPCD.LineStyle = enuLineStyle.lLine
+        moPCD.DrawMode = CInt(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen))
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
-        moPCD.DrawScale = CInt(enuPCDDrawScale.lDevice)
+        moPCD.DrawScale = CInt(0)
         ' The handles span ±3 px around each endpoint, the same size DoSelection hit-tests.
-        moPCD.Line(CShort(enuPCDDrawMode.lXor), fX1 - 3.0!, fY1 - 3.0!, fX1 + 3.0!, fY1 + 3.0!, HighLightColor(moPCD.BackColor))
-        moPCD.Line(CShort(enuPCDDrawMode.lXor), fX2 - 3.0!, fY2 - 3.0!, fX2 + 3.0!, fY2 + 3.0!, HighLightColor(moPCD.BackColor))
+        moPCD.Line(CShort(enuPCDDrawMode.enuDrawXorPen), fX1 - 3.0!, fY1 - 3.0!, fX1 + 3.0!, fY1 + 3.0!, HighLightColor(moPCD.BackColor))
+        moPCD.Line(CShort(enuPCDDrawMode.enuDrawXorPen), fX2 - 3.0!, fY2 - 3.0!, fX2 + 3.0!, fY2 + 3.0!, HighLightColor(moPCD.BackColor))
         moPCD.LineStyle = nStyle
         moPCD.LineWidth = nWidth
         moPCD.DrawMode = nMode
-        moPCD.DrawScale = CInt(enuPCDDrawScale.lDevice)
+        moPCD.DrawScale = CInt(0)
     End Sub
 
     ''' <summary>

@@ -101,9 +101,9 @@ Imports VelnoMex.modGraphUtils
             lStyle = moSettings.lLineStyle
 
             If mbMouseIn Then
-                moPCD.DrawMode = enuPCDDrawMode.MultiplePXOR
+                moPCD.DrawMode = enuPCDDrawMode.enuDrawXorPen
             Else
-                moPCD.DrawMode = enuPCDDrawMode.Copy
+                moPCD.DrawMode = enuPCDDrawMode.enuDrawCopyPen
             End If
 
             moPCD.DrawScale = mlScale
@@ -273,7 +273,7 @@ Imports VelnoMex.modGraphUtils
                 If moPCD.GetDefaultSettings(moSettings.GraphType, abySettings) Then
                     Call SetDefaultSettings(abySettings)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.Violet)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
                 moSettings.nPeriod = moDP.Periodicity
                 moSettings.nCompression = moDP.Compression
@@ -349,7 +349,7 @@ Imports VelnoMex.modGraphUtils
                 nSelect = .DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
                 ' Only the left button starts a drag. Other buttons still change the selection
                 ' through the return value.
-                If nButton And enuMouseButtons.LeftButton Then
+                If nButton And enuMouseButtons.enuLeftButton Then
                     mfX1Orig = mfX1
                     mfX2Orig = mfX2
                     mfY1Orig = mfY1
@@ -608,7 +608,7 @@ Imports VelnoMex.modGraphUtils
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                [Type] = enuGraphType.enuGraphDrawArrow
+                [Type] = enuGraphType.enuGraphTypeArrow
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -681,18 +681,18 @@ Imports VelnoMex.modGraphUtils
         lLineWidth = moPCD.LineWidth
 
         If mbMouseIn Then
-            moPCD.DrawMode = enuPCDDrawMode.MultiplePXOR
+            moPCD.DrawMode = enuPCDDrawMode.enuDrawXorPen
         Else
-            moPCD.DrawMode = enuPCDDrawMode.Copy
+            moPCD.DrawMode = enuPCDDrawMode.enuDrawCopyPen
         End If
-        moPCD.LineStyle = enuLineStyle.enuLineSolid
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
 
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0
 
-        moPCD.Line(enuNotPaintedClrSource.PCS_SpecifyedColor, fDevTX1 - 3, fDevTY1 - 3, fDevTX1 + 3, fDevTY1 + 3, HighLightColor(moPCD.BackColor))
-        moPCD.Line(enuNotPaintedClrSource.PCS_SpecifyedColor, fDevTX2 - 3, fDevTY2 - 3, fDevTX2 + 3, fDevTY2 + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fDevTX1 - 3, fDevTY1 - 3, fDevTX1 + 3, fDevTY1 + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fDevTX2 - 3, fDevTY2 - 3, fDevTX2 + 3, fDevTY2 + 3, HighLightColor(moPCD.BackColor))
 
         moPCD.LineStyle = lStyle
         moPCD.LineWidth = lLineWidth

@@ -103,7 +103,7 @@ Public Class CDrawCycleLines
 
             ' XOR while dragging lets a second drawing of the same image erase it. Otherwise the
             ' copy pen paints normally.
-            moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuPCDModeXOR, enuPCDDrawMode.enuPCDModeCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nNewLineStyle
@@ -163,7 +163,7 @@ Public Class CDrawCycleLines
 
             ' Only the draw mode is restored to its prior value. The scale is set to device units,
             ' and color, style and width stay as set above.
-            moPCD.DrawScale = enuPCDDrawScale.enuPCDDrawScaleDevice
+            moPCD.DrawScale = 0
             moPCD.DrawMode = ePCDOrigDrawMode
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -179,12 +179,12 @@ Public Class CDrawCycleLines
 
         Try
             Select Case nPropId
-                Case enuPCDToolProperty.enuPCDPTLineStyle : GetProperties = moSettings.lLineStyle
-                Case enuPCDToolProperty.enuPCDPTLineWidth : GetProperties = moSettings.lLineWidth
-                Case enuPCDToolProperty.enuPCDPTColor : GetProperties = moSettings.lColor
+                Case enuTrendlineProp.enuLinePropStyle : GetProperties = moSettings.lLineStyle
+                Case enuTrendlineProp.enuLinePropWidth : GetProperties = moSettings.lLineWidth
+                Case enuTrendlineProp.enuLinePropColor : GetProperties = moSettings.lColor
 
                     'Line Start
-                Case enuPCDToolProperty.enuPCDPTX1
+                Case enuTrendlineProp.enuLinePropDate1
                     ' Without data there is no bar to map, so the current time is returned.
                     If moDP Is Nothing Then
                         GetProperties = Now()
@@ -195,7 +195,7 @@ Public Class CDrawCycleLines
                     End If
 
                     'Line End
-                Case enuPCDToolProperty.enuPCDPTX2
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP Is Nothing Then
                         GetProperties = Now()
                     Else
@@ -204,19 +204,19 @@ Public Class CDrawCycleLines
                         moSettings.nPeriod, moSettings.nCompression)
                     End If
 
-                Case enuPCDToolProperty.enuPCDPTY1 : GetProperties = mfY1
-                Case enuPCDToolProperty.enuPCDPTY2 : GetProperties = mfY2
+                Case enuTrendlineProp.enuLinePropPrice1 : GetProperties = mfY1
+                Case enuTrendlineProp.enuLinePropPrice2 : GetProperties = mfY2
 
-                Case enuPCDToolProperty.enuPCDPTTag : GetProperties = moSettings.lTag
-                Case enuOTSettingsProperty.enuOTGraphType : GetProperties = moSettings.GraphType
+                Case enuTrendlineProp.enuLinePropTag : GetProperties = moSettings.lTag
+                Case enuGraphProp.enuGraphType : GetProperties = moSettings.GraphType
 
-                Case enuOTCommonProperty.enuOTPrimaryPane : GetProperties = moSettings.nChartZone
-                Case enuOTCommonProperty.enuOTPeriodicity : GetProperties = moSettings.nPeriod
-                Case enuOTCommonProperty.enuOTCompression : GetProperties = moSettings.nCompression
-                Case enuOTCommonProperty.enuOTTPExchange : GetProperties = moSettings.sTPExchange
-                Case enuOTCommonProperty.enuOTXAcrossBreaks : GetProperties = moSettings.bShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropChartZone : GetProperties = moSettings.nChartZone
+                Case enuGraphProp.enuGraphPropDataPeriod : GetProperties = moSettings.nPeriod
+                Case enuGraphProp.enuGraphPropDataCompression : GetProperties = moSettings.nCompression
+                Case enuGraphProp.enuGraphTPExchange : GetProperties = moSettings.sTPExchange
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : GetProperties = moSettings.bShowAcrossTimeframes
 
-                Case enuPCDToolProperty.enuPCDPTSingleInstance : GetProperties = False
+                Case enuTrendlineProp.enuLinePropAlert : GetProperties = False
 
                 ' Unknown property ids return 0.
                 Case Else : GetProperties = 0
@@ -297,7 +297,7 @@ Public Class CDrawCycleLines
                     SetDefaultSettings(vSetting)
                 Else
                     With moSettings
-                        .lColor = moPCD.Palette(enuPCDPalette.enuPCDP_AnyStudies)
+                        .lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                     End With
                 End If
 
@@ -379,7 +379,7 @@ Public Class CDrawCycleLines
             ' away from the first.
             nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
 
-            If (nButton And enuMouseButtons.enuLeftMouse) Then
+            If (nButton And enuMouseButtons.enuLeftButton) Then
 
                 mfX1Orig = mfX1
                 mfX2Orig = mfX2
@@ -541,12 +541,12 @@ Public Class CDrawCycleLines
 
         Try
             Select Case nPropId
-                Case enuPCDToolProperty.enuPCDPTLineStyle : moSettings.lLineStyle = Value
-                Case enuPCDToolProperty.enuPCDPTLineWidth : moSettings.lLineWidth = Value
-                Case enuPCDToolProperty.enuPCDPTColor : moSettings.lColor = Value
+                Case enuTrendlineProp.enuLinePropStyle : moSettings.lLineStyle = Value
+                Case enuTrendlineProp.enuLinePropWidth : moSettings.lLineWidth = Value
+                Case enuTrendlineProp.enuLinePropColor : moSettings.lColor = Value
 
                     'Line Start
-                Case enuPCDToolProperty.enuPCDPTX1
+                Case enuTrendlineProp.enuLinePropDate1
                     ' Without data an X date cannot be mapped, so it is ignored.
                     If Not moDP Is Nothing Then
                         mfX1 = _
@@ -554,24 +554,24 @@ Public Class CDrawCycleLines
                     End If
 
                     'Line End
-                Case enuPCDToolProperty.enuPCDPTX2
+                Case enuTrendlineProp.enuLinePropDate2
                     If Not moDP Is Nothing Then
                         mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
 
-                Case enuPCDToolProperty.enuPCDPTY1 : mfY1 = Value
-                Case enuPCDToolProperty.enuPCDPTY2 : mfY2 = Value
-                Case enuPCDToolProperty.enuPCDPTTag : moSettings.lTag = Value
+                Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = Value
+                Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = Value
+                Case enuTrendlineProp.enuLinePropTag : moSettings.lTag = Value
 
-                Case enuOTSettingsProperty.enuOTGraphType : moSettings.GraphType = Value
+                Case enuGraphProp.enuGraphType : moSettings.GraphType = Value
 
-                Case enuOTCommonProperty.enuOTPrimaryPane : moSettings.nChartZone = Value
-                Case enuOTCommonProperty.enuOTPeriodicity : moSettings.nPeriod = Value
-                Case enuOTCommonProperty.enuOTCompression : moSettings.nCompression = Value
-                Case enuOTCommonProperty.enuOTTPExchange : moSettings.sTPExchange = Value
+                Case enuGraphProp.enuGraphPropChartZone : moSettings.nChartZone = Value
+                Case enuGraphProp.enuGraphPropDataPeriod : moSettings.nPeriod = Value
+                Case enuGraphProp.enuGraphPropDataCompression : moSettings.nCompression = Value
+                Case enuGraphProp.enuGraphTPExchange : moSettings.sTPExchange = Value
                 ' Only this setting changes how dates map to positions, so only it asks the
                 ' picture to redraw.
-                Case enuOTCommonProperty.enuOTXAcrossBreaks : moSettings.bShowAcrossTimeframes = Value : bOutdated = True
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : moSettings.bShowAcrossTimeframes = Value : bOutdated = True
 
             End Select
 
@@ -625,7 +625,7 @@ Public Class CDrawCycleLines
             Dim sNativeStack As String = String.Empty
 
             Try
-                Type = enuGraphType.enuTLMotive
+                Type = enuGraphType.enuGraphTypeCycleLines
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -689,17 +689,17 @@ Public Class CDrawCycleLines
         eNewLineStyle = moPCD.LineStyle
         nOrigLineWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuPCDModeXOR, enuPCDDrawMode.enuPCDModeCopyPen)
+        moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
 
-        moPCD.LineStyle = enuLineStyle.enuPCD_Solid
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
-        moPCD.DrawScale = enuPCDDrawScale.enuPCDDrawScaleDevice
+        moPCD.DrawScale = 0
 
         ' Each marker spans 3 device units on each side of its end point and is drawn at the
         ' selection box z-order.
-        moPCD.Line(enuPCDZOrder.enuPCDZOrderSelectionBox, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, HighLightColor(moPCD.BackColor))
-        moPCD.Line(enuPCDZOrder.enuPCDZOrderSelectionBox, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
 
         moPCD.LineStyle = eNewLineStyle
         moPCD.LineWidth = nOrigLineWidth

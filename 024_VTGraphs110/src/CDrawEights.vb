@@ -129,35 +129,35 @@ Public Class CDrawEights
         Dim sNativeExceptionInfo As String = String.Empty
         Try
             Select Case nPropId
-                Case enuPropertyId.enuPropLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     Return moSettings.lLineStyle
 
-                Case enuPropertyId.enuPropLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     Return moSettings.lLineWidth
 
-                Case enuPropertyId.enuPropColor
+                Case enuTrendlineProp.enuLinePropColor
                     Return moSettings.lColor
 
-                Case enuPropertyId.enuPropTag
+                Case enuTrendlineProp.enuLinePropTag
                     Return moSettings.lTag
 
                 ' Without a data source the current time is returned in place of a bar date.
-                Case enuPropertyId.enuPropStartDate
+                Case enuTrendlineProp.enuLinePropDate1
                     If moDP IsNot Nothing Then
                         Return ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
                     Return Now
 
-                Case enuPropertyId.enuPropEndDate
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP IsNot Nothing Then
                         Return ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
                     Return Now
 
-                Case enuPropertyId.enuPropStartY
+                Case enuTrendlineProp.enuLinePropPrice1
                     Return mfY1
 
-                Case enuPropertyId.enuPropEndY
+                Case enuTrendlineProp.enuLinePropPrice2
                     Return mfY2
 
                 Case enuEightsProp.enuEightsPropDivideBy
@@ -172,25 +172,25 @@ Public Class CDrawEights
                 Case enuEightsProp.enuEightsPropWidth
                     Return moSettings.fWidth
 
-                Case enuPropertyId.enuPropPCDChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     Return moSettings.nChartZone
 
-                Case enuPropertyId.enuPropPCDPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     Return moSettings.nPeriod
 
-                Case enuPropertyId.enuPropPCDCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     Return moSettings.nCompression
 
-                Case enuPropertyId.enuPropPCDTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     Return moSettings.sTPExchange
 
-                Case enuPropertyId.enuPropPCDShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     Return moSettings.bShowAcrossTimeframes
 
-                Case enuPropertyId.enuPropAlertOnOff
+                Case enuTrendlineProp.enuLinePropAlert
                     Return moSettings.bAlert
 
-                Case enuPropertyId.enuPropAlertEnabledDisabled
+                Case enuTrendlineProp.enuLinePropAlertEnabled
                     Return moSettings.bAlertEnabled
 
                 Case enuEightsProp.enuEightsPropAlertLine
@@ -206,7 +206,7 @@ Public Class CDrawEights
                     Return moSettings.nSubType
 
                     '/ Changed to support backwards compatibility
-                Case enuPropertyId.enuPropOldPropScaleType, enuPropertyId.enuPropScaleType
+                Case enuScaleType.enuScaleTypeAbsValue, enuScaleType.enuScaleTypePercentage
                     ' Old and new scale-type ids read the same value.
                     Return moSettings.nScaleType
 
@@ -224,34 +224,34 @@ Public Class CDrawEights
 
         Try
             Select Case nPropID
-                Case enuPropertyId.enuPropLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     moSettings.lLineStyle = Value
 
-                Case enuPropertyId.enuPropLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     moSettings.lLineWidth = Value
 
-                Case enuPropertyId.enuPropColor
+                Case enuTrendlineProp.enuLinePropColor
                     moSettings.lColor = Value
 
-                Case enuPropertyId.enuPropTag
+                Case enuTrendlineProp.enuLinePropTag
                     moSettings.lTag = Value
 
                 ' The conversion uses the current across-timeframe flag, period and compression,
                 ' so set those before the dates.
-                Case enuPropertyId.enuPropStartDate
+                Case enuTrendlineProp.enuLinePropDate1
                     If moDP IsNot Nothing Then
                         mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
 
-                Case enuPropertyId.enuPropEndDate
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP IsNot Nothing Then
                         mfX2 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
 
-                Case enuPropertyId.enuPropStartY
+                Case enuTrendlineProp.enuLinePropPrice1
                     mfY1 = Value
 
-                Case enuPropertyId.enuPropEndY
+                Case enuTrendlineProp.enuLinePropPrice2
                     mfY2 = Value
 
                 Case enuEightsProp.enuEightsPropDivideBy
@@ -266,23 +266,23 @@ Public Class CDrawEights
                 Case enuEightsProp.enuEightsPropWidth
                     moSettings.fWidth = Value
 
-                Case enuPropertyId.enuPropPCDChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     moSettings.nChartZone = Value
 
-                Case enuPropertyId.enuPropPCDPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     moSettings.nPeriod = Value
 
-                Case enuPropertyId.enuPropPCDCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     moSettings.nCompression = Value
 
-                Case enuPropertyId.enuPropPCDTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     moSettings.sTPExchange = Value
 
-                Case enuPropertyId.enuPropAlertOnOff
+                Case enuTrendlineProp.enuLinePropAlert
                     bUpdate = (moSettings.bAlert <> CBool(Value))
                     moSettings.bAlert = Value
 
-                Case enuPropertyId.enuPropAlertEnabledDisabled
+                Case enuTrendlineProp.enuLinePropAlertEnabled
                     moSettings.bAlertEnabled = Value
 
                 Case enuEightsProp.enuEightsPropAlertLine
@@ -301,13 +301,13 @@ Public Class CDrawEights
                     End If
 
                     '/ Changed to support backwards compatibility
-                Case enuPropertyId.enuPropOldPropScaleType
+                Case enuScaleType.enuScaleTypeAbsValue
                     moSettings.nScaleType = Value
 
-                Case enuPropertyId.enuPropScaleType
+                Case enuScaleType.enuScaleTypePercentage
                     moSettings.nScaleType = Value
 
-                Case enuPropertyId.enuPropPCDShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = Value
                     bUpdate = True
 
@@ -459,7 +459,7 @@ Public Class CDrawEights
                     SetDefaultSettings(abyDefaults)
                     vDefaults = abyDefaults
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPCDPaletteGraph)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphEights)
                     moSettings.bExtendLines = True
                 End If
                 moSettings.nPeriod = oDP.Periodicity
@@ -537,7 +537,7 @@ Public Class CDrawEights
             moPCD.DrawScale = mlScale
             ' A drag uses a different draw mode from the resting state; MouseUp depends on this
             ' when it redraws before and after clearing mbMouseIn.
-            lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotStamp, enuPCDDrawMode.enuPCDDrawModeNotXOR)
+            lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.ForeColor = moSettings.lColor
             moPCD.DrawMode = lDrawMode
 
@@ -657,7 +657,7 @@ Public Class CDrawEights
 
             ' Only the left button starts a drag. Other buttons still report a hit and update
             ' selection.
-            If (nButton And enuMouseButtons.enuMouseLeft) Then
+            If (nButton And enuMouseButtons.enuLeftButton) Then
                 mfX1Orig = mfX1
                 mfX2Orig = mfX2
                 mfY1Orig = mfY1
@@ -963,7 +963,7 @@ Public Class CDrawEights
         lOldPCDDrawMode = moPCD.DrawMode
         nOldStyle = moPCD.LineStyle
         nOldWidth = moPCD.LineWidth
-        lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotStamp, enuPCDDrawMode.enuPCDDrawModeNotXOR)
+        lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
         moPCD.DrawMode = lDrawMode
         ' Handles are drawn solid and 1 px wide in device units. Style, width and draw mode are
         ' restored afterwards, but DrawScale is left at 0.
@@ -1127,7 +1127,7 @@ Public Class CDrawEights
             Case enuGraphType.enuGraphTypeEights
                 IsValidLine = True
 
-            Case enuGraphType.enuGraphTypeFibs
+            Case enuGraphType.enuGraphTypeFibonacciRetracement
                 ' For Fibonacci only levels 0, 3, 4, 5 and 8 are kept. With nDivideBy 8 these are
                 ' 0, 3/8, 1/2, 5/8 and all of the move.
                 IsValidLine = (nLine = 0 Or nLine = 3 Or nLine = 4 Or nLine = 5 Or nLine = 8)
@@ -1155,7 +1155,7 @@ Public Class CDrawEights
 
         fX1 = moPCD.XUserToDev(fX - fDeltaX, mlScale)
         fY1 = moPCD.YUserToDev(fY + fDeltaY, mlScale)
-        moPCD.Text(sLabel, fX1, fY1, 0, 0, moPCD.Palette(enuPCDPalette.enuPCDPaletteText), Nothing, enuTextFormat.enuTextSingleLine Or enuTextFormat.enuTextLeft)
+        moPCD.Text(sLabel, fX1, fY1, 0, 0, moPCD.Palette(enuPCDPalette.enuPalGraphText), Nothing, enuTextFormat.enuTextFormatSingleLine Or enuTextFormat.enuTextFormatLeft)
 
         moPCD.DrawScale = nOldDrawScale
     End Sub

@@ -94,7 +94,7 @@ Public Class CDrawEllipse
             nLineStyle = CType(moSettings.lLineStyle, enuLineStyle)
             ' While a drag is in progress, the XOR pen lets a second identical draw erase the
             ' first.
-            moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.vbXorPen, enuPCDDrawMode.vbCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nLineStyle
@@ -115,7 +115,7 @@ Public Class CDrawEllipse
             End If
 
             If mbSelected = True Then
-                moPCD.LineStyle = enuLineStyle.enuDash
+                moPCD.LineStyle = enuLineStyle.enuLineStyleDash
                 moPCD.Line(0, mfX1, mfY1, mfX2, mfY2, moSettings.lColor)
             End If
 
@@ -137,16 +137,16 @@ Public Class CDrawEllipse
         Try
 
             Select Case nPropId
-                Case enuGraphProperties.enuLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     GetProperties = moSettings.lLineStyle
 
-                Case enuGraphProperties.enuLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     GetProperties = moSettings.lLineWidth
 
-                Case enuGraphProperties.enuColor
+                Case enuTrendlineProp.enuLinePropColor
                     GetProperties = moSettings.lColor
 
-                Case enuGraphProperties.enuX1
+                Case enuTrendlineProp.enuLinePropDate1
                     ' X is returned as a date. Without a data source, the current time is returned
                     ' instead.
                     If moDP IsNot Nothing Then
@@ -155,38 +155,38 @@ Public Class CDrawEllipse
                         GetProperties = Now
                     End If
 
-                Case enuGraphProperties.enuX2
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP IsNot Nothing Then
                         GetProperties = ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
 
-                Case enuGraphProperties.enuY1
+                Case enuTrendlineProp.enuLinePropPrice1
                     GetProperties = mfY1
 
-                Case enuGraphProperties.enuY2
+                Case enuTrendlineProp.enuLinePropPrice2
                     GetProperties = mfY2
 
-                Case enuGraphProperties.enuTag
+                Case enuTrendlineProp.enuLinePropTag
                     GetProperties = moSettings.lTag
 
-                Case enuGraphProperties.enuGraphType
+                Case enuGraphProp.enuGraphType
                     GetProperties = moSettings.GraphType
 
-                Case enuGraphProperties.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = moSettings.nChartZone
 
-                Case enuGraphProperties.enuPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     GetProperties = moSettings.nPeriod
 
-                Case enuGraphProperties.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     GetProperties = moSettings.nCompression
 
-                Case enuGraphProperties.enuExchange
+                Case enuGraphProp.enuGraphTPExchange
                     GetProperties = moSettings.sTPExchange
 
-                Case enuGraphProperties.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     GetProperties = moSettings.bShowAcrossTimeframes
 
                 ' Property ids that are not listed return 0.
@@ -264,7 +264,7 @@ Public Class CDrawEllipse
                 If moPCD.GetDefaultSettings(moSettings.GraphType, ySettings) Then
                     SetDefaultSettings(ySettings)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPaletteTrendLine)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
 
                 moSettings.nPeriod = moDP.Periodicity
@@ -411,7 +411,7 @@ Public Class CDrawEllipse
 
             Dim nSelect As enuSelect : nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
 
-            If (nButton And enuMouseButtons.enuMouseLeft) <> 0 Then
+            If (nButton And enuMouseButtons.enuLeftButton) <> 0 Then
                 ' This snapshot of the anchors lets MouseUp report a change only when the drag
                 ' actually moved something.
                 mfX1Orig = mfX1
@@ -573,29 +573,29 @@ Public Class CDrawEllipse
             Dim bNotify As Boolean
 
             Select Case nPropId
-                Case enuGraphProperties.enuLineStyle : moSettings.lLineStyle = Value
-                Case enuGraphProperties.enuLineWidth : moSettings.lLineWidth = Value
-                Case enuGraphProperties.enuColor : moSettings.lColor = Value
-                Case enuGraphProperties.enuX1
+                Case enuTrendlineProp.enuLinePropStyle : moSettings.lLineStyle = Value
+                Case enuTrendlineProp.enuLinePropWidth : moSettings.lLineWidth = Value
+                Case enuTrendlineProp.enuLinePropColor : moSettings.lColor = Value
+                Case enuTrendlineProp.enuLinePropDate1
                     ' X values arrive as dates and are converted to bar offsets. They are ignored
                     ' while no data source is attached.
                     If moDP Is Nothing = False Then mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case enuGraphProperties.enuX2
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP Is Nothing = False Then mfX2 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case enuGraphProperties.enuY1 : mfY1 = Value
-                Case enuGraphProperties.enuY2 : mfY2 = Value
-                Case enuGraphProperties.enuTag : moSettings.lTag = Value
-                Case enuGraphProperties.enuGraphType
+                Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = Value
+                Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = Value
+                Case enuTrendlineProp.enuLinePropTag : moSettings.lTag = Value
+                Case enuGraphProp.enuGraphType
                     moSettings.GraphType = Value
-                Case enuGraphProperties.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     moSettings.nChartZone = Value
-                Case enuGraphProperties.enuPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     moSettings.nPeriod = Value
-                Case enuGraphProperties.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     moSettings.nCompression = Value
-                Case enuGraphProperties.enuExchange
+                Case enuGraphProp.enuGraphTPExchange
                     moSettings.sTPExchange = Value
-                Case enuGraphProperties.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = Value : bNotify = True
             End Select
 
@@ -657,7 +657,7 @@ Public Class CDrawEllipse
 
             Try
 
-                If mbArc = True Then Type = enuGraphType.enuGraphDrawArc Else Type = enuGraphType.enuGraphDrawEllipse
+                If mbArc = True Then Type = enuGraphType.enuGraphTypeArc Else Type = enuGraphType.enuGraphTypeEllipse
 
             Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeCallstack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallstack, False)
@@ -738,15 +738,15 @@ Public Class CDrawEllipse
         nDrawMode = moPCD.DrawMode
         nPenStyle = moPCD.LineStyle
         nPenWidth = moPCD.LineWidth
-        moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.vbXorPen, enuPCDDrawMode.vbCopyPen)
+        moPCD.DrawMode = IIf(mbMouseIn = True, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
 
-        moPCD.LineStyle = enuLineStyle.enuSolid
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0
 
-        moPCD.Line(enuLineStyle.enuSolidSquare, fOri_X - 3, fOri_Y - 3, fOri_X + 3, fOri_Y + 3, HighLightColor(moPCD.BackColor))
-        moPCD.Line(enuLineStyle.enuSolidSquare, fEnd_X - 3, fEnd_Y - 3, fEnd_X + 3, fEnd_Y + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fOri_X - 3, fOri_Y - 3, fOri_X + 3, fOri_Y + 3, HighLightColor(moPCD.BackColor))
+        moPCD.Line(enuLineFlags.B, fEnd_X - 3, fEnd_Y - 3, fEnd_X + 3, fEnd_Y + 3, HighLightColor(moPCD.BackColor))
         moPCD.LineStyle = nPenStyle
         moPCD.LineWidth = nPenWidth
         moPCD.DrawMode = nDrawMode

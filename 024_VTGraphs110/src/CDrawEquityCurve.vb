@@ -29,6 +29,10 @@ Public Class CDrawEquityCurve
     Private mnSelectedMethod As Integer
     Private moSettings As CDrawSettingsEquityCurve
 
+    Private Enum enuCommonProperties
+        cpRelatedMethod = enuGraphProp.enuGraphPropShowAcrossAllTimeframes + 1
+    End Enum
+
     Public Overrides ReadOnly Property Name() As String
         Get
             Dim sNativeStackInfo As String = String.Empty
@@ -60,7 +64,7 @@ Public Class CDrawEquityCurve
 
             Try
 
-                Type = enuGraphType.gtEquityCurive
+                Type = enuGraphType.enuGraphTypeEquityCurve
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)
@@ -158,7 +162,7 @@ Public Class CDrawEquityCurve
 
             ' Any button other than the left one clears the selection and returns False. A left
             ' click selects only when DoSelection finds a curve.
-            If nButton <> enuMouseButtons.vbLeftButton Then
+            If nButton <> enuMouseButtons.enuLeftButton Then
 
                 Selected = False
                 mnSelectedMethod = -1
@@ -210,7 +214,7 @@ Public Class CDrawEquityCurve
 
         DoSelection = -1
 
-        nScale = moPicture.GetScale(enuPCDChartZone.enuFromTopChartZone)
+        nScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
 
         fUserX = moPicture.XDevToUser(fX, nScale)
         fUserY = moPicture.YDevToUser(fY, nScale)
@@ -248,7 +252,7 @@ Public Class CDrawEquityCurve
             ' method in index order that is within tolerance wins.
             If (nMethodLoop = mnMethod) Or (mnMethod = mnNumMethods) Then
 
-                fValues = moDP.GetDPCalculation(enuDPCalculationType.cTrendValue, CType(-1, enuTerm), New Single() {nMethodLoop}).ArraySingleData(1)
+                fValues = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationEquityCurve, CType(-1, enuTerm), New Single() {nMethodLoop}).ArraySingleData(1)
 
                 ' The value array may be shorter than NumRec, so that method is skipped rather
                 ' than indexed out of range.
@@ -349,6 +353,47 @@ Public Class CDrawEquityCurve
 
         End Try
     End Function
+    Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
+
+        Dim sNativeStackInfo As String = String.Empty
+
+        Try
+
+            Dim nMethod As Integer
+
+            If (mnMethod = mnNumMethods) And (mnSelectedMethod >= 0) Then
+                nMethod = mnSelectedMethod
+            Else
+                nMethod = mnMethod
+            End If
+
+            Select Case nPropId
+
+                Case enuCommonProperties.cpRelatedMethod
+                    mnMethod = CInt(Value)
+                Case 100
+                    moSettings.LineStyle(nMethod) = CType(Value, enuLineStyle)
+                Case 101
+                    moSettings.LineWidth(nMethod) = CShort(Value)
+                Case 102
+                    moSettings(nMethod) = CInt(Value)
+                Case -9999
+                    moSettings.nChartZone = CType(Value, enuPCDChartZone)
+                Case -9998
+                    moSettings.nPeriodicity = CType(Value, enuPeriodicity)
+                Case -9997
+                    moSettings.nCompression = CShort(Value)
+                Case -9993
+                    moSettings.sTPExchange = CStr(Value)
+
+            End Select
+
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStackInfo)
+
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)
+
+        End Try
+    End Sub
     Public Overrides Function GetSettings() As Byte()
 
         Dim sNativeStackInfo As String = String.Empty
@@ -389,7 +434,7 @@ Public Class CDrawEquityCurve
 
             If (moPicture Is Nothing) Or (moDP Is Nothing) Then Exit Sub
 
-            moPicture.DrawMode = enuPCDDrawMode.MODE_IMP
+            moPicture.DrawMode = enuPCDDrawMode.enuDrawCopyPen
 
             ' In summary mode the captions are laid out left to right. Each caption's width moves
             ' the origin along. A hidden method returns width 0, so it leaves no gap.
@@ -421,7 +466,7 @@ Public Class CDrawEquityCurve
         Dim oCalc As CCalculationsBase
 
         'Get the calculation data for this method
-        oCalc = moDP.GetDPCalculation(enuDPCalculationType.cTrendValue, CType(-1, enuTerm), New Single() {nMethod})
+        oCalc = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationEquityCurve, CType(-1, enuTerm), New Single() {nMethod})
 
         'If MethodVisible parameter is false, don't draw
         If oCalc.BooleanValue(0) = False Then Exit Sub
@@ -460,11 +505,11 @@ Public Class CDrawEquityCurve
 
         ' The per-bar result is plotted on the bottom zone scale and the equity on the top zone
         ' scale. The top scale is set last, so the following selection markers use it.
-        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuFromBottomChartZone)
+        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuChartZoneVolumePlot)
 
         moPicture.PolyLine(afTBO, afBar, afBar.Length, nColor)
 
-        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuFromTopChartZone)
+        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
 
         moPicture.PolyLine(afTBO, afValues, afValues.Length, nColor)
 
@@ -483,9 +528,9 @@ Public Class CDrawEquityCurve
         Dim oCaptionFont As stdole.IFontDisp
         Dim sCaption As String
 
-        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuFromTopChartZone)
+        moPicture.DrawScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
 
-        oCalc = moDP.GetDPCalculation(enuDPCalculationType.cTrendValue, CType(-1, enuTerm), New Single() {nMethod})
+        oCalc = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationEquityCurve, CType(-1, enuTerm), New Single() {nMethod})
 
         ' Hidden methods, and unchosen methods in summary mode, return 0 so the caller does not
         ' advance the caption origin.
@@ -551,19 +596,19 @@ Public Class CDrawEquityCurve
         nLineStyle = CShort(moPicture.LineStyle)
         nLineWidth = moPicture.LineWidth
 
-        moPicture.LineStyle = enuLineStyle.sSolid
+        moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
         moPicture.LineWidth = CShort(1)
 
         moPicture.DrawScale = 0
 
-        nScale = moPicture.GetScale(enuPCDChartZone.enuFromTopChartZone)
+        nScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
 
         fDevX1 = moPicture.XUserToDev(fUserX, nScale)
         fDevY1 = moPicture.YUserToDev(fUserY, nScale)
 
         ' The marker is a short diagonal stroke 3 device units either side of the point, drawn in
         ' a colour derived from the background so that it contrasts.
-        moPicture.Line(Graphics.enuPicturePenType.PEN_DASH_DOT, fDevX1 - 3, fDevY1 - 3, fDevX1 + 3, fDevY1 + 3, HighLightColor(moPicture.BackColor))
+        moPicture.Line(enuLineFlags.B, fDevX1 - 3, fDevY1 - 3, fDevX1 + 3, fDevY1 + 3, HighLightColor(moPicture.BackColor))
 
         moPicture.LineStyle = CType(nLineStyle, enuLineStyle)
         moPicture.LineWidth = nLineWidth

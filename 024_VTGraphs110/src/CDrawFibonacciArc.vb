@@ -57,7 +57,7 @@ Imports VelnoMex.modGraphUtils
 			Dim eDrawMode As enuPCDDrawMode = moPCD.DrawMode
 			Dim eLineStyle As enuLineStyle = CType(moSettings.lLineStyle, enuLineStyle)
 
-			moPCD.DrawMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotXOR, enuPCDDrawMode.enuPCDDrawModeInvert), enuPCDDrawMode)
+			moPCD.DrawMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
 			moPCD.DrawScale = mlScale
 			moPCD.ForeColor = moSettings.lColor
 			moPCD.LineStyle = eLineStyle
@@ -229,7 +229,7 @@ Imports VelnoMex.modGraphUtils
 					If moPCD.GetDefaultSettings(moSettings.GraphType, varDefSetting) Then
 						SetDefaultSettings(CType(varDefSetting, Byte()))
 					Else
-						moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPCDPaletteSupportResistance1)
+						moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
 					End If
 					moSettings.nPeriod = moDP.Periodicity
 					moSettings.nCompression = moDP.Compression
@@ -381,7 +381,7 @@ Imports VelnoMex.modGraphUtils
 			End If
 
 			Dim nSelect As enuSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
-			If (nButton And enuMouseButtons.enuMouseButtonLeft) <> 0 Then
+			If (nButton And enuMouseButtons.enuLeftButton) <> 0 Then
 				' This snapshot lets MouseUp report GraphChange only when something actually
 				' moved.
 				mfX1Orig = mfX1
@@ -620,7 +620,7 @@ Imports VelnoMex.modGraphUtils
 			Dim sNativeErr As String = String.Empty
 
 			Try
-				Return enuGraphType.enuGraphTypeDrawFibonacciArc
+				Return enuGraphType.enuGraphTypeFibonacciArc
 
 			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErr, False)
@@ -671,7 +671,7 @@ Imports VelnoMex.modGraphUtils
 		Dim eLineStyle As enuLineStyle = moPCD.LineStyle
 		Dim lLineWidth As Short = moPCD.LineWidth
 
-		moPCD.DrawMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotXOR, enuPCDDrawMode.enuPCDDrawModeInvert), enuPCDDrawMode)
+		moPCD.DrawMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
 		moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
 		moPCD.LineWidth = CShort(1)
 		moPCD.ForeColor = moSettings.lColor

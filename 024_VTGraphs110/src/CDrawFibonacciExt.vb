@@ -90,7 +90,7 @@ Imports VelnoMex
                 lLineStyle = moSettings.lLineStyle
                 ' XOR while dragging lets the next identical Draw remove this image without a full
                 ' repaint.
-                moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.PCD_XORPEN, ZenveLor.enuPCDDrawMode.PCD_COPYPEN)
+                moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen)
                 moPCD.DrawScale = mlScale
                 moPCD.ForeColor = moSettings.lColor
                 moPCD.LineStyle = lLineStyle
@@ -247,7 +247,7 @@ Imports VelnoMex
                     If moPCD.GetDefaultSettings(moSettings.GraphType, vRes) Then
                         SetDefaultSettings(CType(vRes, Byte()))
                     Else
-                        moSettings.lColor = moPCD.Palette(ZenveLor.enuPCDPalette.PCD_GRAPH_COLOR)
+                        moSettings.lColor = moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGraphLine)
                     End If
                     moSettings.nPeriod = moDP.Periodicity
                     moSettings.nCompression = moDP.Compression
@@ -295,7 +295,7 @@ Imports VelnoMex
                     mbMouseIn = False
                 End If
                 nTmp = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
-                If nButton And ZenveLor.enuMouseButtons.MOUSE_LEFT Then
+                If nButton And ZenveLor.enuMouseButtons.enuLeftButton Then
                     ' Snapshot of all six coordinates; MouseUp compares against it to decide
                     ' whether to call GraphChange.
                     mfX1Orig = mfX1
@@ -541,7 +541,7 @@ Imports VelnoMex
         Get
             Dim z As String = String.Empty
             Try
-                [Type] = ZenveLor.enuGraphType.enuDrawFibonacciExt
+                [Type] = ZenveLor.enuGraphType.enuGraphTypeFibonacciExt
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
             End Try
@@ -708,8 +708,8 @@ Imports VelnoMex
         lDrawMode = moPCD.DrawMode
         lLineStyle = moPCD.LineStyle
         nLineWidth = moPCD.LineWidth
-        moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.PCD_XORPEN, ZenveLor.enuPCDDrawMode.PCD_COPYPEN)
-        moPCD.LineStyle = ZenveLor.enuLineStyle.PCD_SOLID
+        moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = ZenveLor.enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         ' Scale 0 because these coordinates are already in device units.
@@ -841,11 +841,11 @@ Imports VelnoMex
         If bShowAtLeft Then
             x = moPCD.XUserToDev(fX - fHorDiff, mlScale)
             y = moPCD.YUserToDev(fY + fVerDiff, mlScale)
-            moPCD.Text(sLabel, x, y, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.PCD_GRID_COLOR), Nothing, ZenveLor.enuTextFormat.PCD_DT_RIGHT Or ZenveLor.enuTextFormat.PCD_DT_VCENTER)
+            moPCD.Text(sLabel, x, y, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGridlines), Nothing, ZenveLor.enuTextFormat.enuTextFormatRight Or ZenveLor.enuTextFormat.enuTextFormatVCenter)
         Else
             x = moPCD.XUserToDev(fX + fHorDiff, mlScale)
             y = moPCD.YUserToDev(fY + fVerDiff, mlScale)
-            moPCD.Text(sLabel, x, y, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.PCD_GRID_COLOR), Nothing, ZenveLor.enuTextFormat.PCD_DT_LEFT Or ZenveLor.enuTextFormat.PCD_DT_VCENTER)
+            moPCD.Text(sLabel, x, y, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGridlines), Nothing, ZenveLor.enuTextFormat.enuTextFormatLeft Or ZenveLor.enuTextFormat.enuTextFormatVCenter)
         End If
         moPCD.DrawScale = nScale
 

@@ -109,45 +109,45 @@ Public Class CDrawFulcrum
 		Dim sNativeInfo As String = String.Empty
 		Try
 			Select Case nPropId
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionWidth : GetProperties = moSettings.nTradingCushionWidth
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionColor : GetProperties = moSettings.nTradingCushionColor
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionStyle : GetProperties = moSettings.nTradingCushionStyle
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionWidth : GetProperties = moSettings.nFulcrumCushionWidth
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionColor : GetProperties = moSettings.nFulcrumCushionColor
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionStyle : GetProperties = moSettings.nFulcrumCushionStyle
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumWidth : GetProperties = moSettings.nFulcrumWidth
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumColor : GetProperties = moSettings.nFulcrumColor
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumStyle : GetProperties = moSettings.nFulcrumStyle
+				Case enuFulcrumProp.enuLinePropTradingCushionWidth : GetProperties = moSettings.nTradingCushionWidth
+				Case enuFulcrumProp.enuLinePropTradingCushionColor : GetProperties = moSettings.nTradingCushionColor
+				Case enuFulcrumProp.enuLinePropTradingCushionStyle : GetProperties = moSettings.nTradingCushionStyle
+				Case enuFulcrumProp.enuLinePropFulcrumCushionWidth : GetProperties = moSettings.nFulcrumCushionWidth
+				Case enuFulcrumProp.enuLinePropFulcrumCushionColor : GetProperties = moSettings.nFulcrumCushionColor
+				Case enuFulcrumProp.enuLinePropFulcrumCushionStyle : GetProperties = moSettings.nFulcrumCushionStyle
+				Case enuFulcrumProp.enuLinePropFulcrumWidth : GetProperties = moSettings.nFulcrumWidth
+				Case enuFulcrumProp.enuLinePropFulcrumColor : GetProperties = moSettings.nFulcrumColor
+				Case enuFulcrumProp.enuLinePropFulcrumStyle : GetProperties = moSettings.nFulcrumStyle
 				' Without a provider the date properties report Now.
-				Case IFulcrum.enuFulcrumProperties.enuDateX1 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX1) Else GetProperties = Now
-				Case IFulcrum.enuFulcrumProperties.enuDateX2 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX2) Else GetProperties = Now
-				Case IFulcrum.enuFulcrumProperties.enuDateMid : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfXMid) Else GetProperties = Now
-				Case IFulcrum.enuFulcrumProperties.enuPriceY1 : GetProperties = mfY1
-				Case IFulcrum.enuFulcrumProperties.enuPriceY2 : GetProperties = mfY2
-				Case IFulcrum.enuFulcrumProperties.enuPriceMid : GetProperties = mfYMid
-				Case IFulcrum.enuFulcrumProperties.enuTag : GetProperties = moSettings.lTag
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionActive : GetProperties = mbTradingCushionActive
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionActive : GetProperties = mbFulcrumCushionActive
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushion : GetProperties = mfTradingCushion
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushion : GetProperties = mfFulcrumCushion
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionUnit : GetProperties = mnTradingCushionUnit
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionUnit : GetProperties = mnFulcrumCushionUnit
-				Case IFulcrum.enuFulcrumProperties.enuATRPeriods : GetProperties = mnATRPeriods
-				Case IFulcrum.enuFulcrumProperties.enuDateActivated : GetProperties = mdDateActivated
-				Case IFulcrum.enuFulcrumProperties.enuDateExpired : GetProperties = mdDateExpired
-				Case IFulcrum.enuFulcrumProperties.enuExpired : GetProperties = mbExpired
-				Case IFulcrum.enuFulcrumProperties.enuEditingTradeParams : GetProperties = mbEditingTradeParams
-				Case IFulcrum.enuFulcrumProperties.enuTradeCondition : GetProperties = mnTradeCondition
+				Case enuFulcrumProp.enuLinePropDate1 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX1) Else GetProperties = Now
+				Case enuFulcrumProp.enuLinePropDate2 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX2) Else GetProperties = Now
+				Case enuFulcrumProp.enuLinePropDateMid : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfXMid) Else GetProperties = Now
+				Case enuFulcrumProp.enuLinePropPrice1 : GetProperties = mfY1
+				Case enuFulcrumProp.enuLinePropPrice2 : GetProperties = mfY2
+				Case enuFulcrumProp.enuLinePropPriceMid : GetProperties = mfYMid
+				Case enuFulcrumProp.enuLinePropTag : GetProperties = moSettings.lTag
+				Case enuFulcrumProp.enuLinePropTradingCushionActive : GetProperties = mbTradingCushionActive
+				Case enuFulcrumProp.enuLinePropFulcrumCushionActive : GetProperties = mbFulcrumCushionActive
+				Case enuFulcrumProp.enuLinePropTradingCushion : GetProperties = mfTradingCushion
+				Case enuFulcrumProp.enuLinePropFulcrumCushion : GetProperties = mfFulcrumCushion
+				Case enuFulcrumProp.enuLinePropTradingCushionUnit : GetProperties = mnTradingCushionUnit
+				Case enuFulcrumProp.enuLinePropFulcrumCushionUnit : GetProperties = mnFulcrumCushionUnit
+				Case enuFulcrumProp.enuLinePropATRPeriods : GetProperties = mnATRPeriods
+				Case enuFulcrumProp.enuLinePropDateActivated : GetProperties = mdDateActivated
+				Case enuFulcrumProp.enuLinePropDateExpired : GetProperties = mdDateExpired
+				Case enuFulcrumProp.enuLinePropExpired : GetProperties = mbExpired
+				Case enuFulcrumProp.enuLinePropEditingTradingParams : GetProperties = mbEditingTradeParams
+				Case enuFulcrumProp.enuLinePropTradeCondition : GetProperties = mnTradeCondition
 				' This id reads and writes the end X position.
-				Case IFulcrum.enuFulcrumProperties.enuPriceY2Only : GetProperties = mfX2
-				Case IGraphBase.enuGraphProperties.enuGraphType : GetProperties = moSettings.GraphType
-				Case IGraphBase.enuGraphProperties.enuChartZone : GetProperties = moSettings.nChartZone
-				Case IGraphBase.enuGraphProperties.enuPeriodicity : GetProperties = moSettings.nPeriod
-				Case IGraphBase.enuGraphProperties.enuCompression : GetProperties = moSettings.nCompression
-				Case IGraphBase.enuGraphProperties.enuTPExchange : GetProperties = moSettings.sTPExchange
+				Case enuFulcrumProp.enuLinePropEndTBO : GetProperties = mfX2
+				Case enuGraphProp.enuGraphType : GetProperties = moSettings.GraphType
+				Case enuGraphProp.enuGraphPropChartZone : GetProperties = moSettings.nChartZone
+				Case enuGraphProp.enuGraphPropDataPeriod : GetProperties = moSettings.nPeriod
+				Case enuGraphProp.enuGraphPropDataCompression : GetProperties = moSettings.nCompression
+				Case enuGraphProp.enuGraphTPExchange : GetProperties = moSettings.sTPExchange
 				' Always reports inactive.
-				Case IGraphBase.enuGraphProperties.enuActive : GetProperties = False
-				Case IGraphBase.enuGraphProperties.enuEnabled : GetProperties = Not mbGraphDisabled
+				Case enuGraphProp.enuGraphActive : GetProperties = False
+				Case enuTrendlineProp.enuLinePropAlertEnabled : GetProperties = Not mbGraphDisabled
 				' Unknown ids return 0.
 				Case Else : GetProperties = 0
 			End Select
@@ -163,36 +163,36 @@ Public Class CDrawFulcrum
 			Dim fNewY2 As Single
 			
 			Select Case nPropID
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionWidth : moSettings.nTradingCushionWidth = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionColor : moSettings.nTradingCushionColor = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionStyle : moSettings.nTradingCushionStyle = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionWidth : moSettings.nFulcrumCushionWidth = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionColor : moSettings.nFulcrumCushionColor = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionStyle : moSettings.nFulcrumCushionStyle = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumWidth : moSettings.nFulcrumWidth = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumColor : moSettings.nFulcrumColor = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumStyle : moSettings.nFulcrumStyle = Value
-				Case IFulcrum.enuFulcrumProperties.enuDateX1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(Value)
-				Case IFulcrum.enuFulcrumProperties.enuDateX2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(Value)
-				Case IFulcrum.enuFulcrumProperties.enuDateMid : If Not moDP Is Nothing Then mfXMid = ConvertDateToTBO(Value)
-				Case IFulcrum.enuFulcrumProperties.enuPriceY1 : mfY1 = Value
-				Case IFulcrum.enuFulcrumProperties.enuPriceY2 : mfY2 = Value
-				Case IFulcrum.enuFulcrumProperties.enuPriceMid : mfYMid = Value
-				Case IFulcrum.enuFulcrumProperties.enuTag : moSettings.lTag = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionActive : mbTradingCushionActive = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionActive : mbFulcrumCushionActive = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushion : mfTradingCushion = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushion : mfFulcrumCushion = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradingCushionUnit : mnTradingCushionUnit = Value
-				Case IFulcrum.enuFulcrumProperties.enuFulcrumCushionUnit : mnFulcrumCushionUnit = Value
-				Case IFulcrum.enuFulcrumProperties.enuATRPeriods : mnATRPeriods = Value
-				Case IFulcrum.enuFulcrumProperties.enuDateActivated : mdDateActivated = Value
-				Case IFulcrum.enuFulcrumProperties.enuDateExpired : mdDateExpired = Value
-				Case IFulcrum.enuFulcrumProperties.enuExpired : mbExpired = Value
-				Case IFulcrum.enuFulcrumProperties.enuEditingTradeParams : mbEditingTradeParams = Value
-				Case IFulcrum.enuFulcrumProperties.enuTradeCondition : mnTradeCondition = Value
+				Case enuFulcrumProp.enuLinePropTradingCushionWidth : moSettings.nTradingCushionWidth = Value
+				Case enuFulcrumProp.enuLinePropTradingCushionColor : moSettings.nTradingCushionColor = Value
+				Case enuFulcrumProp.enuLinePropTradingCushionStyle : moSettings.nTradingCushionStyle = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushionWidth : moSettings.nFulcrumCushionWidth = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushionColor : moSettings.nFulcrumCushionColor = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushionStyle : moSettings.nFulcrumCushionStyle = Value
+				Case enuFulcrumProp.enuLinePropFulcrumWidth : moSettings.nFulcrumWidth = Value
+				Case enuFulcrumProp.enuLinePropFulcrumColor : moSettings.nFulcrumColor = Value
+				Case enuFulcrumProp.enuLinePropFulcrumStyle : moSettings.nFulcrumStyle = Value
+				Case enuFulcrumProp.enuLinePropDate1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(Value)
+				Case enuFulcrumProp.enuLinePropDate2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(Value)
+				Case enuFulcrumProp.enuLinePropDateMid : If Not moDP Is Nothing Then mfXMid = ConvertDateToTBO(Value)
+				Case enuFulcrumProp.enuLinePropPrice1 : mfY1 = Value
+				Case enuFulcrumProp.enuLinePropPrice2 : mfY2 = Value
+				Case enuFulcrumProp.enuLinePropPriceMid : mfYMid = Value
+				Case enuFulcrumProp.enuLinePropTag : moSettings.lTag = Value
+				Case enuFulcrumProp.enuLinePropTradingCushionActive : mbTradingCushionActive = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushionActive : mbFulcrumCushionActive = Value
+				Case enuFulcrumProp.enuLinePropTradingCushion : mfTradingCushion = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushion : mfFulcrumCushion = Value
+				Case enuFulcrumProp.enuLinePropTradingCushionUnit : mnTradingCushionUnit = Value
+				Case enuFulcrumProp.enuLinePropFulcrumCushionUnit : mnFulcrumCushionUnit = Value
+				Case enuFulcrumProp.enuLinePropATRPeriods : mnATRPeriods = Value
+				Case enuFulcrumProp.enuLinePropDateActivated : mdDateActivated = Value
+				Case enuFulcrumProp.enuLinePropDateExpired : mdDateExpired = Value
+				Case enuFulcrumProp.enuLinePropExpired : mbExpired = Value
+				Case enuFulcrumProp.enuLinePropEditingTradingParams : mbEditingTradeParams = Value
+				Case enuFulcrumProp.enuLinePropTradeCondition : mnTradeCondition = Value
 					
-				Case IFulcrum.enuFulcrumProperties.enuPriceY2Only
+				Case enuFulcrumProp.enuLinePropEndTBO
 					fNewY2 = Value
 					' The new Y2 is read off the current line at the new end, so it must be
 					' computed before mfX2 is overwritten; the line keeps its slope. Example:
@@ -211,11 +211,11 @@ Public Class CDrawFulcrum
 						mfYMid = CalculateY(mfX1, mfX2, mfXMid, mfY1, mfY2)
 					End If
 					
-				Case IGraphBase.enuGraphProperties.enuChartZone : moSettings.nChartZone = Value
-				Case IGraphBase.enuGraphProperties.enuPeriodicity : moSettings.nPeriod = Value
-				Case IGraphBase.enuGraphProperties.enuCompression : moSettings.nCompression = Value
-				Case IGraphBase.enuGraphProperties.enuTPExchange : moSettings.sTPExchange = Value
-				Case IGraphBase.enuGraphProperties.enuEnabled : mbGraphDisabled = Not CBool(Value)
+				Case enuGraphProp.enuGraphPropChartZone : moSettings.nChartZone = Value
+				Case enuGraphProp.enuGraphPropDataPeriod : moSettings.nPeriod = Value
+				Case enuGraphProp.enuGraphPropDataCompression : moSettings.nCompression = Value
+				Case enuGraphProp.enuGraphTPExchange : moSettings.sTPExchange = Value
+				Case enuTrendlineProp.enuLinePropAlertEnabled : mbGraphDisabled = Not CBool(Value)
 			End Select
 			
 			If bDraw And Not moPCD Is Nothing Then
@@ -362,7 +362,7 @@ Public Class CDrawFulcrum
 				If moPCD.GetDefaultSettings(moSettings.GraphType, vTemp) Then
 					SetDefaultSettings(vTemp)
 				Else
-					moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPCDPaletteIndicators)
+					moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
 				End If
 				moSettings.nPeriod = moDP.Periodicity
 				moSettings.nCompression = moDP.Compression
@@ -437,7 +437,7 @@ Public Class CDrawFulcrum
 			lDrawMode = moPCD.DrawMode
 			' In XOR mode a second identical drawing erases the first. During a drag NotXOR is
 			' used instead. The caller's mode is put back at the end.
-			moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotXOR, enuPCDDrawMode.enuPCDDrawModeXOR)
+			moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
 			moPCD.DrawScale = mlScale
 			moPCD.LineStyle = moSettings.lLineStyle
 			moPCD.LineWidth = moSettings.lLineWidth
@@ -451,15 +451,15 @@ Public Class CDrawFulcrum
 				nIndex = nLastRec
 			End If
 			
-			nY1Low = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY1, False)
-			nY2Low = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY2, False)
-			nY1High = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY1, False)
-			nY2High = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY2, False)
+			nY1Low = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY1, False)
+			nY2Low = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY2, False)
+			nY1High = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY1, False)
+			nY2High = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY2, False)
 			
-			nTrdLowPrice = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY1, False)
-			nTrdLowPriceEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY2, False)
-			nTrdHighPrice = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY1, False)
-			nTrdHighPriceEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY2, False)
+			nTrdLowPrice = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY1, False)
+			nTrdLowPriceEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY2, False)
+			nTrdHighPrice = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY1, False)
+			nTrdHighPriceEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY2, False)
 			
 			DrawFulcrumLine(mfX1, mfY1, mfX2, mfY2, mfX2, moSettings.nFulcrumStyle, moSettings.nFulcrumColor, moSettings.nFulcrumWidth)
 			
@@ -508,7 +508,7 @@ Public Class CDrawFulcrum
 			
 			' The snapshot is taken only on a left press. MouseUp compares against it to decide
 			' whether to report a change.
-			If nButton And enuMouseButtons.enuMouseButtonLeft Then
+			If nButton And enuMouseButtons.enuLeftButton Then
 				mfX1Orig = mfX1
 				mfX2Orig = mfX2
 				mfY1Orig = mfY1
@@ -593,35 +593,35 @@ Public Class CDrawFulcrum
 				' non-negative amount in its current unit. Example: the pointer at 103 over a line
 				' price of 100 gives 3 points or 3 percent.
 				Case enuSelect.enuSelectTradingAbove
-					nY1TL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, nDevY3, False)
+					nY1TL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, nDevY3, False)
 					
 					If nY - nY1TL > 0 Or (Not mbFulcrumCushionActive And nY - nDevY3 > 0) Then
-						mfTradingCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
+						mfTradingCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
 					End If
 					
 				' Mirror of the case above for the lower trading band.
 				Case enuSelect.enuSelectTradingBelow
-					nY1BL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, nDevY3, False)
+					nY1BL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, nDevY3, False)
 					
 					If (nY1BL - nY > 0) Or (Not mbFulcrumCushionActive And (nDevY3 - nY > 0)) Then
-						mfTradingCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
+						mfTradingCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
 					End If
 					
 				' With the trading band on, the upper fulcrum band must stay between the line and
 				' the upper trading band. Otherwise it only has to stay above the line.
 				Case enuSelect.enuSelectFulcrumAbove
-					nY2TL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, nDevY3, False)
+					nY2TL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, nDevY3, False)
 					
 					If nY - nDevY3 > 0 And (nY2TL - nY > 0 Or (Not mbTradingCushionActive And nY - nDevY3 > 0)) Then
-						mfFulcrumCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
+						mfFulcrumCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
 					End If
 					
 				' Mirror of the case above for the lower bands.
 				Case enuSelect.enuSelectFulcrumBelow
-					nY2BL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, nDevY3, False)
+					nY2BL = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, nDevY3, False)
 					
 					If (nDevY3 - nY > 0) And (nY - nY2BL > 0 Or (Not mbTradingCushionActive And nDevY3 - nY > 0)) Then
-						mfFulcrumCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
+						mfFulcrumCushion = Math.Abs(CalculateOffset(moDP, nIndex, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mnATRPeriods, nDevY3, nY, moDP.TickSize, False))
 					End If
 					
 				Case enuSelect.enuSelectPoint1
@@ -782,7 +782,7 @@ Public Class CDrawFulcrum
 					Exit Function
 				Else
 					'If the line has been completely outdated
-					If moSettings.GraphType = enuGraphType.enuTrendLineBroken And (Not bP1Inside) And (Not bP2Inside) Then
+					If moSettings.GraphType = enuGraphType.enuGraphTypeFulcrum And (Not bP1Inside) And (Not bP2Inside) Then
 						IsOutdated = True
 						Exit Function
 					End If
@@ -861,15 +861,15 @@ Public Class CDrawFulcrum
 			nIndex = nEndRec
 		End If
 		
-		nLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY1, False)
-		nHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY1, False)
-		nTrdLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY1, False)
-		nTrdHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY1, False)
+		nLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY1, False)
+		nHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY1, False)
+		nTrdLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY1, False)
+		nTrdHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY1, False)
 		
-		nLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY2, False)
-		nHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY2, False)
-		nTrdLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY2, False)
-		nTrdHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY2, False)
+		nLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY2, False)
+		nHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY2, False)
+		nTrdLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY2, False)
+		nTrdHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY2, False)
 		
 		nX1 = moPCD.XUserToDev(mfX1, mlScale)
 		nY1 = moPCD.YUserToDev(mfY1, mlScale)
@@ -893,10 +893,10 @@ Public Class CDrawFulcrum
 		Dim patternHold As enuLineStyle = moPCD.LineStyle
 		Dim widthHold As Short = moPCD.LineWidth
 		
-		moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeNotXOR, enuPCDDrawMode.enuPCDDrawModeXOR)
-		moPCD.LineStyle = enuLineStyle.enuPCDSolid
+		moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+		moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
 		moPCD.LineWidth = 1
-		moPCD.DrawScale = enuPCDDrawScale.enuPCDDrawScaleNone
+		moPCD.DrawScale = 0
 		
 		If mbFulcrumCushionActive Then
 			moPCD.Line(22, nX1 - 3, nLowLine - 3, nX1 + 3, nLowLine + 3, HighLightColor(moPCD.BackColor))
@@ -972,15 +972,15 @@ Public Class CDrawFulcrum
 			nIndex = nEndRec
 		End If
 		
-		nLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY1, False)
-		nHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY1, False)
-		nTrdLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY1, False)
-		nTrdHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY1, False)
+		nLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY1, False)
+		nHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY1, False)
+		nTrdLowLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY1, False)
+		nTrdHighLine = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY1, False)
 		
-		nLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnFulcrumCushionUnit, mfY2, False)
-		nHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnFulcrumCushionUnit, mfY2, False)
-		nTrdLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy, mnTradingCushionUnit, mfY2, False)
-		nTrdHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuOffsetTrdLmtSell, mnTradingCushionUnit, mfY2, False)
+		nLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnFulcrumCushionUnit, mfY2, False)
+		nHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfFulcrumCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnFulcrumCushionUnit, mfY2, False)
+		nTrdLowLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuAbovePriorFill, mnTradingCushionUnit, mfY2, False)
+		nTrdHighLineEnd = GetPriceFromOffset(moDP, nIndex, mnATRPeriods, mfTradingCushion, IOrder.enuOffsetDirection.enuBelowPriorFill, mnTradingCushionUnit, mfY2, False)
 		
 		nX1 = moPCD.XUserToDev(mfX1, mlScale)
 		nY1 = moPCD.YUserToDev(mfY1, mlScale)
@@ -1127,15 +1127,15 @@ Public Class CDrawFulcrum
 		With oDP
 			If oDP Is Nothing Then Exit Sub
 			If .NumRec <= 0 Then Exit Sub
-			If goGlobals.Mode = enuMode.enuModeNormal Or goGlobals.Mode = enuMode.enuModeStudy Or goGlobals.Mode = enuMode.enuModeStrategy Then
+			If goGlobals.Mode = enuMode.REAL_MODE Or goGlobals.Mode = enuMode.AUTO_MODE Or goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE Then
 				nEndRec = .NumRec - 1
 				dEndDate = .Date(nEndRec)
 				dLastClose = .Close(nEndRec)
 			Else
 				Dim dTempDate As Date
 				
-				If goGlobals.Mode = enuMode.enuModeLabGame Then
-					dTempDate = goGlobals.LabMarketDate
+				If goGlobals.Mode = enuMode.LAB_MODE Then
+					dTempDate = goGlobals.OT_Now()
 					nEndRec = .FindRecordByDate(dTempDate)
 					
 					If nEndRec >= 0 Then
@@ -1143,8 +1143,8 @@ Public Class CDrawFulcrum
 						dLastClose = .Close(nEndRec)
 					End If
 					
-				ElseIf goGlobals.Mode = enuMode.enuModeIntraday Then 
-					dTempDate = goGlobals.GameMarketDate
+				ElseIf goGlobals.Mode = enuMode.GAME_MODE Then 
+					dTempDate = goGlobals.OT_Now()
 					nEndRec = .FindRecordByDate(dTempDate)
 					
 					If nEndRec >= 0 Then
@@ -1188,29 +1188,29 @@ Public Class CDrawFulcrum
 			' 1.5 ATR with an ATR of 2 is 3, so a TrdLmtBuy level on entry 100 is 103 and
 			' TrdLmtSell is 97. 2 percent of a previous close of 50 is 1. The offset is held as
 			' Single.
-			Case IOrder.enuOffsetUnit.enuUnitATR : fTempOffset = dOffset * oDP.ATREx((nCalcRec - 1), nATRPeriods)
-			Case IOrder.enuOffsetUnit.enuUnitPercent : fTempOffset = (dOffset / 100) * oDP.Close(nCalcRec - 1)
-			Case IOrder.enuOffsetUnit.enuUnitPoints : fTempOffset = dOffset
+			Case IOrder.enuOffsetUnit.enuOffsetUnitATR : fTempOffset = dOffset * oDP.ATREx((nCalcRec - 1), nATRPeriods)
+			Case IOrder.enuOffsetUnit.enuOffsetUnitPercent : fTempOffset = (dOffset / 100) * oDP.Close(nCalcRec - 1)
+			Case IOrder.enuOffsetUnit.enuOffsetUnitPoints : fTempOffset = dOffset
 			' Price units make the offset the level itself and skip the direction step below.
-			Case IOrder.enuOffsetUnit.enuUnitPriceAbsolute, IOrder.enuOffsetUnit.enuUnitPriceRelative : dLevel = dOffset
+			Case IOrder.enuOffsetUnit.enuOffsetVirtualLevel, IOrder.enuOffsetUnit.enuOffsetUnitNone : dLevel = dOffset
 		End Select
 		
 		' An unlisted unit leaves the offset at 0, so the level equals the base price of the
 		' direction.
-		If nUnit <> IOrder.enuOffsetUnit.enuUnitPriceAbsolute And nUnit <> IOrder.enuOffsetUnit.enuUnitPriceRelative Then
+		If nUnit <> IOrder.enuOffsetUnit.enuOffsetVirtualLevel And nUnit <> IOrder.enuOffsetUnit.enuOffsetUnitNone Then
 			Select Case nDirection
-				Case IOrder.enuOffsetDirection.enuOffsetBarLastClose : dLevel = oDP.Close(nCalcRec) + (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetBarLastHigh : dLevel = oDP.High(nCalcRec) + (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetBarLastLow : dLevel = oDP.Close(nCalcRec) - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetBarLastOpen : dLevel = oDP.Low(nCalcRec) - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy : dLevel = dEntry + (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdLmtSell : dLevel = dEntry - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdStpBuy : dLevel = oDP.Close(nCalcRec - 1) + (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdStpSell : dLevel = oDP.High(nCalcRec - 1) + (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdTrlBuy : dLevel = oDP.Close(nCalcRec - 1) - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetTrdTrlSell : dLevel = oDP.Low(nCalcRec - 1) - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetAlgoIn : dLevel = oDP.Open(nCalcRec) - (fTempOffset)
-				Case IOrder.enuOffsetDirection.enuOffsetAlgoOut : dLevel = oDP.Open(nCalcRec) + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAboveClose : dLevel = oDP.Close(nCalcRec) + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAboveHigh : dLevel = oDP.High(nCalcRec) + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowClose : dLevel = oDP.Close(nCalcRec) - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowLow : dLevel = oDP.Low(nCalcRec) - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAbovePriorFill : dLevel = dEntry + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowPriorFill : dLevel = dEntry - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAboveClosePrior : dLevel = oDP.Close(nCalcRec - 1) + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAboveHighPrior : dLevel = oDP.High(nCalcRec - 1) + (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowClosePrior : dLevel = oDP.Close(nCalcRec - 1) - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowLowPrior : dLevel = oDP.Low(nCalcRec - 1) - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuBelowOpen : dLevel = oDP.Open(nCalcRec) - (fTempOffset)
+				Case IOrder.enuOffsetDirection.enuAboveOpen : dLevel = oDP.Open(nCalcRec) + (fTempOffset)
 			End Select
 		End If
 		
@@ -1221,18 +1221,18 @@ Public Class CDrawFulcrum
 		Dim dBasis As Double
 		
 		Select Case nDirection
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastClose : dBasis = oDP.Close(nRec)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastHigh : dBasis = oDP.High(nRec)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastLow : dBasis = oDP.Close(nRec)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastOpen : dBasis = oDP.Low(nRec)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy : dBasis = dEntry
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtSell : dBasis = dEntry
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpBuy : dBasis = oDP.Close(nRec - 1)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlBuy : dBasis = oDP.Close(nRec - 1)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpSell : dBasis = oDP.High(nRec - 1)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlSell : dBasis = oDP.Low(nRec - 1)
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoIn : dBasis = oDP.Open(nRec)
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoOut : dBasis = oDP.Open(nRec)
+			Case IOrder.enuOffsetDirection.enuAboveClose : dBasis = oDP.Close(nRec)
+			Case IOrder.enuOffsetDirection.enuAboveHigh : dBasis = oDP.High(nRec)
+			Case IOrder.enuOffsetDirection.enuBelowClose : dBasis = oDP.Close(nRec)
+			Case IOrder.enuOffsetDirection.enuBelowLow : dBasis = oDP.Low(nRec)
+			Case IOrder.enuOffsetDirection.enuAbovePriorFill : dBasis = dEntry
+			Case IOrder.enuOffsetDirection.enuBelowPriorFill : dBasis = dEntry
+			Case IOrder.enuOffsetDirection.enuAboveClosePrior : dBasis = oDP.Close(nRec - 1)
+			Case IOrder.enuOffsetDirection.enuBelowClosePrior : dBasis = oDP.Close(nRec - 1)
+			Case IOrder.enuOffsetDirection.enuAboveHighPrior : dBasis = oDP.High(nRec - 1)
+			Case IOrder.enuOffsetDirection.enuBelowLowPrior : dBasis = oDP.Low(nRec - 1)
+			Case IOrder.enuOffsetDirection.enuBelowOpen : dBasis = oDP.Open(nRec)
+			Case IOrder.enuOffsetDirection.enuAboveOpen : dBasis = oDP.Open(nRec)
 		End Select
 		
 		' Rounding basis and level to the tick before measuring keeps a points offset a whole
@@ -1242,63 +1242,63 @@ Public Class CDrawFulcrum
 		Select Case nUnit
 			' This is floating division, so an ATR or basis of 0 gives infinity or NaN rather than
 			' an error.
-			Case IOrder.enuOffsetUnit.enuUnitATR : CalculateOffset = CalculateATROffset(nDirection, oDP.ATREx(nRec - 1, nATRPeriods), dLevel, dBasis)
-			Case IOrder.enuOffsetUnit.enuUnitPercent : CalculateOffset = CalculatePercentOffset(nDirection, dLevel, dBasis)
-			Case IOrder.enuOffsetUnit.enuUnitPoints : CalculateOffset = CalculatePointsOffset(nDirection, dLevel, dBasis)
-			Case IOrder.enuOffsetUnit.enuUnitPriceAbsolute, IOrder.enuOffsetUnit.enuUnitPriceRelative : CalculateOffset = dLevel
+			Case IOrder.enuOffsetUnit.enuOffsetUnitATR : CalculateOffset = CalculateATROffset(nDirection, oDP.ATREx(nRec - 1, nATRPeriods), dLevel, dBasis)
+			Case IOrder.enuOffsetUnit.enuOffsetUnitPercent : CalculateOffset = CalculatePercentOffset(nDirection, dLevel, dBasis)
+			Case IOrder.enuOffsetUnit.enuOffsetUnitPoints : CalculateOffset = CalculatePointsOffset(nDirection, dLevel, dBasis)
+			Case IOrder.enuOffsetUnit.enuOffsetVirtualLevel, IOrder.enuOffsetUnit.enuOffsetUnitNone : CalculateOffset = dLevel
 		End Select
 	End Function
 	
 	Private Function CalculateATROffset(ByVal nDirection As IOrder.enuOffsetDirection, ByVal dATR As Single, ByVal dLevel As Double, ByVal dBasis As Double) As Double
 		Select Case nDirection
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastClose : Return (dLevel - dBasis) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpBuy : Return (dLevel - dBasis) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastHigh : Return (dLevel - dBasis) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpSell : Return (dLevel - dBasis) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastLow : Return (dBasis - dLevel) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlBuy : Return (dBasis - dLevel) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastOpen : Return (dBasis - dLevel) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlSell : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuAboveClose : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuAboveClosePrior : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuAboveHigh : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuAboveHighPrior : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowClose : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowClosePrior : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowLow : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowLowPrior : Return (dBasis - dLevel) / dATR
 			' Signs make the offset positive when the level lies on the band's own side: above the
 			' basis for TrdLmtBuy, below it for TrdLmtSell.
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy : Return (dLevel - dBasis) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtSell : Return (dBasis - dLevel) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoIn : Return (dBasis - dLevel) / dATR
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoOut : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuAbovePriorFill : Return (dLevel - dBasis) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowPriorFill : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuBelowOpen : Return (dBasis - dLevel) / dATR
+			Case IOrder.enuOffsetDirection.enuAboveOpen : Return (dLevel - dBasis) / dATR
 		End Select
 	End Function
 	
 	Private Function CalculatePercentOffset(ByVal nDirection As IOrder.enuOffsetDirection, ByVal dLevel As Double, ByVal dBasis As Double) As Double
 		Select Case nDirection
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastClose : Return (dLevel - dBasis) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpBuy : Return (dLevel - dBasis) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastHigh : Return (dLevel - dBasis) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpSell : Return (dLevel - dBasis) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastLow : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlBuy : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastOpen : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlSell : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy : Return (dLevel - dBasis) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtSell : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoIn : Return (dBasis - dLevel) / dBasis * 100
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoOut : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAboveClose : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAboveClosePrior : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAboveHigh : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAboveHighPrior : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowClose : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowClosePrior : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowLow : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowLowPrior : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAbovePriorFill : Return (dLevel - dBasis) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowPriorFill : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuBelowOpen : Return (dBasis - dLevel) / dBasis * 100
+			Case IOrder.enuOffsetDirection.enuAboveOpen : Return (dLevel - dBasis) / dBasis * 100
 		End Select
 	End Function
 	
 	Private Function CalculatePointsOffset(ByVal nDirection As IOrder.enuOffsetDirection, ByVal dLevel As Double, ByVal dBasis As Double) As Double
 		Select Case nDirection
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastClose : Return (dLevel - dBasis)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpBuy : Return (dLevel - dBasis)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastHigh : Return (dLevel - dBasis)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdStpSell : Return (dLevel - dBasis)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastLow : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlBuy : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetBarLastOpen : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdTrlSell : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtBuy : Return (dLevel - dBasis)
-			Case IOrder.enuOffsetDirection.enuOffsetTrdLmtSell : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoIn : Return (dBasis - dLevel)
-			Case IOrder.enuOffsetDirection.enuOffsetAlgoOut : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuAboveClose : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuAboveClosePrior : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuAboveHigh : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuAboveHighPrior : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuBelowClose : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuBelowClosePrior : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuBelowLow : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuBelowLowPrior : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuAbovePriorFill : Return (dLevel - dBasis)
+			Case IOrder.enuOffsetDirection.enuBelowPriorFill : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuBelowOpen : Return (dBasis - dLevel)
+			Case IOrder.enuOffsetDirection.enuAboveOpen : Return (dLevel - dBasis)
 		End Select
 	End Function
 	

@@ -107,7 +107,7 @@ Option Explicit On
             enLineStyle = moSettings.lLineStyle
             ' In XOR mode, drawing the same fan twice restores the pixels. A drag can
             ' therefore erase the previous image by redrawing it before moving.
-            moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.PCD_XOR, ZenveLor.enuPCDDrawMode.PCD_COPY)
+            moPCD.DrawMode = IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = enLineStyle
@@ -152,44 +152,44 @@ Option Explicit On
             ' Ids enuImplementation+0 to +7 are line style, width, colour, X1 date, X2 date,
             ' Y1, Y2 and tag. They must match SetProperties.
             Select Case nPropId
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 0
+                Case enuTrendlineProp.enuLinePropStyle
                     GetProperties = moSettings.lLineStyle
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 1
+                Case enuTrendlineProp.enuLinePropWidth
                     GetProperties = moSettings.lLineWidth
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 2
+                Case enuTrendlineProp.enuLinePropColor
                     GetProperties = moSettings.lColor
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 3
+                Case enuTrendlineProp.enuLinePropDate1
                     If Not moDP Is Nothing Then
                         GetProperties = modGraphMain.ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         ' Without a data provider, the date ids return the current time.
                         GetProperties = Now
                     End If
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 4
+                Case enuTrendlineProp.enuLinePropDate2
                     If Not moDP Is Nothing Then
                         GetProperties = modGraphMain.ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 5
+                Case enuTrendlineProp.enuLinePropPrice1
                     GetProperties = mfY1
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 6
+                Case enuTrendlineProp.enuLinePropPrice2
                     GetProperties = mfY2
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 7
+                Case enuTrendlineProp.enuLinePropTag
                     GetProperties = moSettings.lTag
-                Case ZenveLor.enuOTGraphSettings.enuGraphType
+                Case enuGraphProp.enuGraphType
                     GetProperties = moSettings.GraphType
-                Case ZenveLor.enuOTGraphSettings.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = moSettings.nChartZone
-                Case ZenveLor.enuOTGraphSettings.enuPeriodicity
+                Case enuGraphProp.enuGraphPropDataPeriod
                     GetProperties = moSettings.nPeriod
-                Case ZenveLor.enuOTGraphSettings.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     GetProperties = moSettings.nCompression
-                Case ZenveLor.enuOTGraphSettings.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     GetProperties = moSettings.sTPExchange
-                Case ZenveLor.enuOTGraphSettings.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     GetProperties = moSettings.bShowAcrossTimeframes
-                Case ZenveLor.enuOTGraphSettings.enuDateFromCursorPrice
+                Case enuTrendlineProp.enuLinePropAlert
                     GetProperties = False
                 Case Else
                     ' Unknown ids return 0.
@@ -265,7 +265,7 @@ Option Explicit On
                 Else
                     ' With no stored defaults, only the colour is set. Line style and width
                     ' keep their current values.
-                    moSettings.lColor = moPCD.Palette(ZenveLor.enuPCDPalette.PAL_DEFAULT_DRAW_FOREGROUND)
+                    moSettings.lColor = moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGraphLine)
                 End If
 
                 moSettings.nPeriod = moDP.Periodicity
@@ -387,7 +387,7 @@ Option Explicit On
 
                 ' An annotation outside the view is outdated only in its own timeframe. In any
                 ' other timeframe it is reported as not outdated.
-                If moSettings.GraphType = ZenveLor.enuGraphType.enuGRAnnotation Then
+                If moSettings.GraphType = ZenveLor.enuGraphType.enuGraphTypeGannFan Then
                     'NOTE: When an annotation object is visible in the base timeframe only, it will be treated as a manual object
                     'The check on Periodicity & Compression in case of "Show across timeframes" is done in the ActiveX because
                     'for this object type there is only one settings set per object, not one per compression/periodicity set
@@ -649,38 +649,38 @@ Option Explicit On
         Try
             ' Same id layout as GetProperties. Unknown ids are ignored.
             Select Case nPropId
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 0
+                Case enuTrendlineProp.enuLinePropStyle
                     moSettings.lLineStyle = CInt(Value)
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 1
+                Case enuTrendlineProp.enuLinePropWidth
                     moSettings.lLineWidth = CInt(Value)
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 2
+                Case enuTrendlineProp.enuLinePropColor
                     moSettings.lColor = CInt(Value)
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 3
+                Case enuTrendlineProp.enuLinePropDate1
                     ' Without a data provider the date is dropped and X1 keeps its value.
                     If Not moDP Is Nothing Then
                         mfX1 = modGraphMain.ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 4
+                Case enuTrendlineProp.enuLinePropDate2
                     If Not moDP Is Nothing Then
                         mfX2 = modGraphMain.ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 5
+                Case enuTrendlineProp.enuLinePropPrice1
                     mfY1 = CSng(Value)
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 6
+                Case enuTrendlineProp.enuLinePropPrice2
                     mfY2 = CSng(Value)
-                Case ZenveLor.enuOTGraphSettings.enuImplementation + 7
+                Case enuTrendlineProp.enuLinePropTag
                     moSettings.lTag = CInt(Value)
-                Case ZenveLor.enuOTGraphSettings.enuGraphType
+                Case enuGraphProp.enuGraphType
                     moSettings.GraphType = CType(Value, ZenveLor.enuGraphType)
-                Case ZenveLor.enuOTGraphSettings.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     moSettings.nChartZone = CType(Value, ZenveLor.enuPCDChartZone)
-                Case ZenveLor.enuOTGraphSettings.enuPeriodicity
+                Case enuGraphProp.enuGraphPropDataPeriod
                     moSettings.nPeriod = CType(Value, ZenveLor.enuPeriodicity)
-                Case ZenveLor.enuOTGraphSettings.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     moSettings.nCompression = CShort(Value)
-                Case ZenveLor.enuOTGraphSettings.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     moSettings.sTPExchange = CStr(Value)
-                Case ZenveLor.enuOTGraphSettings.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = CBool(Value)
                     ' Only this id reports GraphChange. Other changes appear on the caller's
                     ' next redraw.
@@ -740,7 +740,7 @@ Option Explicit On
             Dim sStack As String = String.Empty
 
             Try
-                Type = ZenveLor.enuGraphType.enuGRGannFan
+                Type = ZenveLor.enuGraphType.enuGraphTypeGannFan
 
             Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
                 ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
@@ -813,16 +813,16 @@ Option Explicit On
         enLineStyle = moPCD.LineStyle
         nLineWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = IIf(mbMouseIn = True, ZenveLor.enuPCDDrawMode.PCD_XOR, ZenveLor.enuPCDDrawMode.PCD_COPY)
+        moPCD.DrawMode = IIf(mbMouseIn = True, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen)
 
-        moPCD.LineStyle = ZenveLor.enuLineStyle.enuLineSolid
+        moPCD.LineStyle = ZenveLor.enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0 ' Use device coordinates
 
         'Draws the two boxes with relative color
-        moPCD.Line(ZenveLor.enuDrawStyle.PCD_DS_BOX, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, VelnoMex.modGraphUtils.HighLightColor(moPCD.BackColor))
-        moPCD.Line(ZenveLor.enuDrawStyle.PCD_DS_BOX, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, VelnoMex.modGraphUtils.HighLightColor(moPCD.BackColor))
+        moPCD.Line(ZenveLor.enuLineFlags.B, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, VelnoMex.modGraphUtils.HighLightColor(moPCD.BackColor))
+        moPCD.Line(ZenveLor.enuLineFlags.B, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, VelnoMex.modGraphUtils.HighLightColor(moPCD.BackColor))
 
         'Restore picture style properties
         moPCD.LineStyle = enLineStyle
@@ -960,7 +960,7 @@ Option Explicit On
         ' expect device coordinates.
         fPosY = moPCD.YUserToDev(fY + sngSpaceY, mlScale)
 
-        moPCD.Text(sLabel, fPosX, fPosY, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.PAL_INDICATOR_PANEL), Nothing, ZenveLor.enuTextFormat.PCD_TA_MIDDLELEFT)
+        moPCD.Text(sLabel, fPosX, fPosY, 0, 0, moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGraphText), Nothing, ZenveLor.enuTextFormat.enuTextFormatVCenter)
 
         moPCD.DrawScale = lDrawScale
     End Sub

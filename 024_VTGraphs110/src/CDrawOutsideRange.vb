@@ -94,7 +94,7 @@ Public Class CDrawOutsideRange
 
       ' While dragging, the XOR pen lets a second identical draw erase the first. MouseUp depends
       ' on this.
-      moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.PCD_XORPEN, enuPCDDrawMode.PCD_COPYPEN)
+      moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
       moPCD.DrawScale = mlScale
 
       moPCD.ForeColor = moSettings.nColor
@@ -131,7 +131,7 @@ Public Class CDrawOutsideRange
       ' Each dashed guide sits halfway between a box edge and its band. For example, Y1 = 100 and
       ' YR1 = 95.5 puts the horizontal guide at 97.75. The vertical guides run at the box's centre
       ' X.
-      moPCD.LineStyle = enuLineStyle.enuLSDash
+      moPCD.LineStyle = enuLineStyle.enuLineStyleDash
       moPCD.LineIntoMargin(0, mfX1, (mfY1 + mfYR1) / 2, mfX2, (mfY1 + mfYR1) / 2, moSettings.nColor)
       moPCD.LineIntoMargin(0, (mfX1 + mfX2) / 2, mfY1, (mfX1 + mfX2) / 2, mfYR1, moSettings.nColor)
       moPCD.LineIntoMargin(0, mfX1, (mfY2 + mfYR2) / 2, mfX2, (mfY2 + mfYR2) / 2, moSettings.nColor)
@@ -146,6 +146,13 @@ Public Class CDrawOutsideRange
     End Try
   End Sub
 
+  ''' <summary>
+  ''' The points that place the graph, as X (TBO) and Y (price) pairs.
+  ''' </summary>
+  Private Function GraphPoints() As Single()
+    Return New Single() {mfX1, mfY1, mfX2, mfY2, mfX2, mfYR1, mfX2, mfYR2}
+  End Function
+
   Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
     Dim sNativeTrace As String = String.Empty
     Dim oProp As Object
@@ -153,64 +160,64 @@ Public Class CDrawOutsideRange
     Try
 
       Select Case nPropId
-        Case enuGOProperties.enuLineStyle
+        Case enuOutRangeProp.enuLinePropStyle
           oProp = moSettings.nStyle
 
-        Case enuGOProperties.enuLineWidth
+        Case enuOutRangeProp.enuLinePropWidth
           oProp = moSettings.nWidth
 
-        Case enuGOProperties.enuForeColor
+        Case enuOutRangeProp.enuLinePropColor
           oProp = moSettings.nColor
 
         ' Without a data source, both date properties report the current time.
-        Case enuGOProperties.enuDate
+        Case enuOutRangeProp.enuLinePropDate1
           If moDP IsNot Nothing Then
             oProp = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
           Else
             oProp = Now
           End If
 
-        Case enuGOProperties.enuDate2
+        Case enuOutRangeProp.enuLinePropDate2
           If moDP IsNot Nothing Then
             oProp = ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
           Else
             oProp = Now
           End If
 
-        Case enuGOProperties.enuY1
+        Case enuOutRangeProp.enuLinePropPrice1
           oProp = mfY1
 
-        Case enuGOProperties.enuY2
+        Case enuOutRangeProp.enuLinePropPrice2
           oProp = mfY2
 
-        Case enuGOProperties.enuY1R
+        Case enuOutRangeProp.enuLinePropPriceR1
           oProp = mfYR1
 
-        Case enuGOProperties.enuY2R
+        Case enuOutRangeProp.enuLinePropPriceR2
           oProp = mfYR2
 
-        Case enuGOProperties.enuTag
+        Case enuOutRangeProp.enuLinePropTag
           oProp = moSettings.lTag
 
-        Case enuGOProperties.enuGOType
+        Case enuGraphProp.enuGraphType
           oProp = moSettings.GraphType
 
-        Case enuGOProperties.enuChartZone
+        Case enuGraphProp.enuGraphPropChartZone
           oProp = moSettings.nChartZone
 
-        Case enuGOProperties.enuDateTBPeriod
+        Case enuGraphProp.enuGraphPropDataPeriod
           oProp = moSettings.nPeriod
 
-        Case enuGOProperties.enuDateTBCompression
+        Case enuGraphProp.enuGraphPropDataCompression
           oProp = moSettings.nCompression
 
-        Case enuGOProperties.enuTPExchange
+        Case enuGraphProp.enuGraphTPExchange
           oProp = moSettings.sTPExchange
 
-        Case enuGOProperties.enuGOShowAcrossIntervals
+        Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
           oProp = moSettings.bShowAcrossTimeframes
 
-        Case CGraphBase.enuPrivateGOProperties.enuGOPoints
+        Case enuOutRangeProp.enuGraphPoints
           oProp = GraphPoints()
 
         ' Unknown ids return 0. An exception in this method returns Nothing.
@@ -283,7 +290,7 @@ Public Class CDrawOutsideRange
         If moPCD.GetDefaultSettings(moSettings.GraphType, oProp) Then
           SetDefaultSettings(oProp)
         Else
-          moSettings.nColor = moPCD.Palette(enuPCDPalette.enuPCDForeColor)
+          moSettings.nColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
         End If
 
         'not loading settings, give the ability to set date on right click
@@ -561,65 +568,65 @@ Public Class CDrawOutsideRange
     Try
 
       Select Case nPropId
-        Case enuGOProperties.enuLineStyle
+        Case enuOutRangeProp.enuLinePropStyle
           moSettings.nStyle = CInt(Value)
 
-        Case enuGOProperties.enuLineWidth
+        Case enuOutRangeProp.enuLinePropWidth
           moSettings.nWidth = CShort(Value)
 
-        Case enuGOProperties.enuForeColor
+        Case enuOutRangeProp.enuLinePropColor
           moSettings.nColor = CInt(Value)
 
         ' Conversion uses the period and compression currently stored, so those must be set before
         ' the dates for them to map onto the intended bars.
-        Case enuGOProperties.enuDate    'Start
+        Case enuOutRangeProp.enuLinePropDate1    'Start
           If moDP IsNot Nothing Then
             mfX1 = ConvertDateToTBO(CType(Value, Date), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
           End If
-        Case enuGOProperties.enuDate2 'end
+        Case enuOutRangeProp.enuLinePropDate2 'end
           If moDP IsNot Nothing Then
             mfX2 = ConvertDateToTBO(CType(Value, Date), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
           End If
 
-        Case enuGOProperties.enuY1
+        Case enuOutRangeProp.enuLinePropPrice1
           mfY1 = CSng(Value)
 
-        Case enuGOProperties.enuY2
+        Case enuOutRangeProp.enuLinePropPrice2
           mfY2 = CSng(Value)
 
         ' Assigning either band marks the bands as set, so Draw stops deriving them from Y1 and
         ' Y2.
-        Case enuGOProperties.enuY1R
+        Case enuOutRangeProp.enuLinePropPriceR1
           mfYR1 = CSng(Value)
           mbInit = True
 
-        Case enuGOProperties.enuY2R
+        Case enuOutRangeProp.enuLinePropPriceR2
           mfYR2 = CSng(Value)
           mbInit = True
 
-        Case enuGOProperties.enuTag
+        Case enuOutRangeProp.enuLinePropTag
           moSettings.lTag = CInt(Value)
 
-        Case enuGOProperties.enuGOType
+        Case enuGraphProp.enuGraphType
           moSettings.GraphType = CInt(Value)
 
-        Case enuGOProperties.enuChartZone
+        Case enuGraphProp.enuGraphPropChartZone
           moSettings.nChartZone = CInt(Value)
 
-        Case enuGOProperties.enuDateTBPeriod
+        Case enuGraphProp.enuGraphPropDataPeriod
           moSettings.nPeriod = CType(Value, enuPeriodicity)
 
-        Case enuGOProperties.enuDateTBCompression
+        Case enuGraphProp.enuGraphPropDataCompression
           moSettings.nCompression = CShort(Value)
 
-        Case enuGOProperties.enuTPExchange
+        Case enuGraphProp.enuGraphTPExchange
           moSettings.sTPExchange = CStr(Value)
 
-        Case enuGOProperties.enuGOShowAcrossIntervals
+        Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
           moSettings.bShowAcrossTimeframes = CBool(Value)
           bChange = True
 
-        Case CType(enuPrivateGOProperties.enuGORealLine, CGraphBase.enuGOProperties)
+        Case enuGraphProp.enuGraphActive
           mbRealLine = CBool(Value)
       End Select
 
@@ -668,7 +675,7 @@ Public Class CDrawOutsideRange
       Dim nType As enuGraphType
 
       Try
-        nType = enuGraphType.enuOutsideRange
+        nType = enuGraphType.enuGraphTypeOutsideRange
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeTrace)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeTrace)
       End Try
@@ -888,17 +895,17 @@ Public Class CDrawOutsideRange
     nStyle = moPCD.LineStyle
     nWidth = moPCD.LineWidth
 
-    moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.PCD_XORPEN, enuPCDDrawMode.PCD_COPYPEN)
-    moPCD.LineStyle = enuLineStyle.enuLSSolid
+    moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+    moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
     moPCD.LineWidth = 1
     moPCD.ForeColor = moSettings.nColor
 
     'draw anchors
     moPCD.DrawScale = 0
-    moPCD.LineIntoMargin(enuPCDChartZone.enuPCDChart, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, HighLightColor(moPCD.BackColor))
-    moPCD.LineIntoMargin(enuPCDChartZone.enuPCDChart, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
-    moPCD.LineIntoMargin(enuPCDChartZone.enuPCDChart, fX2 - 3, fYR1 - 3, fX2 + 3, fYR1 + 3, HighLightColor(moPCD.BackColor))
-    moPCD.LineIntoMargin(enuPCDChartZone.enuPCDChart, fX2 - 3, fYR2 - 3, fX2 + 3, fYR2 + 3, HighLightColor(moPCD.BackColor))
+    moPCD.LineIntoMargin(enuLineFlags.B, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, HighLightColor(moPCD.BackColor))
+    moPCD.LineIntoMargin(enuLineFlags.B, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
+    moPCD.LineIntoMargin(enuLineFlags.B, fX2 - 3, fYR1 - 3, fX2 + 3, fYR1 + 3, HighLightColor(moPCD.BackColor))
+    moPCD.LineIntoMargin(enuLineFlags.B, fX2 - 3, fYR2 - 3, fX2 + 3, fYR2 + 3, HighLightColor(moPCD.BackColor))
 
     moPCD.LineStyle = nStyle
     moPCD.LineWidth = nWidth

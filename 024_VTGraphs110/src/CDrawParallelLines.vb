@@ -87,7 +87,7 @@ Imports VelnoMex.modGraphUtils
             nLineStyle = moSettings.lLineStyle
 
             ' XOR while dragging lets drawing the same pair a second time erase it.
-            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDXOrPen, enuPCDDrawMode.enuPCDCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = Me.mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nLineStyle
@@ -230,7 +230,7 @@ Imports VelnoMex.modGraphUtils
                 If moPCD.GetDefaultSettings(moSettings.GraphType, vSettings) Then
                     SetDefaultSettings(vSettings)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.PD_Parallel_Lines)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
 
                 moSettings.nPeriod = moDP.Periodicity
@@ -318,7 +318,7 @@ Imports VelnoMex.modGraphUtils
             ' returns Point2, so the first press drags the second end away from the first.
             Dim nSelect As enuSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
 
-            If CBool(nButton And enuMouseButtons.Left) Then
+            If CBool(nButton And enuMouseButtons.enuLeftButton) Then
                 ' These are kept so MouseUp can tell whether the drag actually moved an end.
                 mfX1Orig = mfX1
                 mfX2Orig = mfX2
@@ -589,7 +589,7 @@ Imports VelnoMex.modGraphUtils
         Get
             Dim sSource As String = String.Empty
             Try
-                Type = enuGraphType.enuGraphTypeDrawParallelLines
+                Type = enuGraphType.enuGraphTypeParallelLines
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -646,8 +646,8 @@ Imports VelnoMex.modGraphUtils
         nLineWidth = moPCD.LineWidth
 
         ' Impostazione delle proprietà
-        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDXOrPen, enuPCDDrawMode.enuPCDCopyPen)
-        moPCD.LineStyle = CType(enuDash.PS_SOLID, enuLineStyle)
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = CType(enuLineStyle.enuLineStyleSolid, enuLineStyle)
         moPCD.LineWidth = CShort(1)
         moPCD.ForeColor = moSettings.lColor
         ' The points here are already converted to device units with mlScale, so they are drawn
@@ -656,11 +656,11 @@ Imports VelnoMex.modGraphUtils
 
         ' Disegno delle linee parallele
         If mnSelect = enuSelect.enuSelectDistance Then
-            moPCD.Line(enuPCDDrawMode.enuPCDMerge, fDX1 - 3, fDY1 + fDDistance - 3, fDX1 + 3, fDY1 + fDDistance + 3, HighLightColor(moPCD.BackColor))
-            moPCD.Line(enuPCDDrawMode.enuPCDMerge, fDX2 - 3, fDY2 + fDDistance - 3, fDX2 + 3, fDY2 + fDDistance + 3, HighLightColor(moPCD.BackColor))
+            moPCD.Line(enuLineFlags.B, fDX1 - 3, fDY1 + fDDistance - 3, fDX1 + 3, fDY1 + fDDistance + 3, HighLightColor(moPCD.BackColor))
+            moPCD.Line(enuLineFlags.B, fDX2 - 3, fDY2 + fDDistance - 3, fDX2 + 3, fDY2 + fDDistance + 3, HighLightColor(moPCD.BackColor))
         Else
-            moPCD.Line(enuPCDDrawMode.enuPCDMerge, fDX1 - 3, fDY1 - 3, fDX1 + 3, fDY1 + 3, HighLightColor(moPCD.BackColor))
-            moPCD.Line(enuPCDDrawMode.enuPCDMerge, fDX2 - 3, fDY2 - 3, fDX2 + 3, fDY2 + 3, HighLightColor(moPCD.BackColor))
+            moPCD.Line(enuLineFlags.B, fDX1 - 3, fDY1 - 3, fDX1 + 3, fDY1 + 3, HighLightColor(moPCD.BackColor))
+            moPCD.Line(enuLineFlags.B, fDX2 - 3, fDY2 - 3, fDX2 + 3, fDY2 + 3, HighLightColor(moPCD.BackColor))
         End If
 
         ' Ripristino delle impostazioni originali

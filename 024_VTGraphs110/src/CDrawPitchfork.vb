@@ -109,8 +109,8 @@ Public Class CDrawPitchfork
 		nWidth = moPCD.LineWidth
 		
 		' While dragging, XOR lets the same draw call erase the previous image.
-		moPCD.DrawMode = CType(IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuXOR, ZenveLor.enuPCDDrawMode.enuCopyPen), ZenveLor.enuPCDDrawMode)
-		moPCD.LineStyle = ZenveLor.enuLineStyle.enuSolid
+		moPCD.DrawMode = CType(IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen), ZenveLor.enuPCDDrawMode)
+		moPCD.LineStyle = ZenveLor.enuLineStyle.enuLineStyleSolid
 		moPCD.LineWidth = 1
 		moPCD.ForeColor = moSettings.nColor
 		
@@ -317,7 +317,7 @@ Public Class CDrawPitchfork
 			
 			nMode = moPCD.DrawMode
 			nStyle = moSettings.nStyle
-			moPCD.DrawMode = CType(IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuXOR, ZenveLor.enuPCDDrawMode.enuCopyPen), ZenveLor.enuPCDDrawMode)
+			moPCD.DrawMode = CType(IIf(mbMouseIn, ZenveLor.enuPCDDrawMode.enuDrawXorPen, ZenveLor.enuPCDDrawMode.enuDrawCopyPen), ZenveLor.enuPCDDrawMode)
 			moPCD.DrawScale = mlScale
 			moPCD.ForeColor = moSettings.nColor
 			moPCD.LineStyle = nStyle
@@ -346,16 +346,16 @@ Public Class CDrawPitchfork
 		Try
 			Select Case nPropId
 				
-				Case ZenveLor.enuGraphProperty.enuStyle
+				Case ZenveLor.enuPitchforkProp.enuLinePropLinetyle
 					GetProperties = moSettings.nStyle
 					
-				Case ZenveLor.enuGraphProperty.enuWidth
+				Case ZenveLor.enuPitchforkProp.enuLinePropLineWidth
 					GetProperties = moSettings.nWidth
 					
-				Case ZenveLor.enuGraphProperty.enuColor
+				Case ZenveLor.enuPitchforkProp.enuLinePropLineColor
 					GetProperties = moSettings.nColor
 					
-				Case ZenveLor.enuGraphProperty.enuStartDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate1
 					
 					' If moDP is not assigned, we're loading the study for the property browser
 					If Not moDP Is Nothing Then
@@ -366,7 +366,7 @@ Public Class CDrawPitchfork
 						GetProperties = Now()
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuMidDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate2
 					
 					' If moDP is not assigned, we're loading the study for the property browser
 					If Not moDP Is Nothing Then
@@ -375,7 +375,7 @@ Public Class CDrawPitchfork
 						GetProperties = Now()
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuEndDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate3
 					
 					' If moDP is not assigned, we're loading the study for the property browser
 					If Not moDP Is Nothing Then
@@ -384,35 +384,35 @@ Public Class CDrawPitchfork
 						GetProperties = Now()
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuStartY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice1
 					GetProperties = mfY1
 					
-				Case ZenveLor.enuGraphProperty.enuMidY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice2
 					GetProperties = mfY2
 					
-				Case ZenveLor.enuGraphProperty.enuEndY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice3
 					GetProperties = mfY3
 					
-				Case ZenveLor.enuGraphProperty.enuTag
+				Case ZenveLor.enuPitchforkProp.enuLinePropTag
 					GetProperties = moSettings.lTag
 					
 					'Common GraphBase2 Settings
-				Case ZenveLor.enuGraphProperty2.enuGraphType
+				Case ZenveLor.enuGraphProp.enuGraphType
 					GetProperties = moSettings.GraphType
 					
-				Case ZenveLor.enuGraphProperty2.enuChartZone
+				Case ZenveLor.enuGraphProp.enuGraphPropChartZone
 					GetProperties = moSettings.nChartZone
 					
-				Case ZenveLor.enuGraphProperty2.enuPeriod
+				Case ZenveLor.enuGraphProp.enuGraphPropDataPeriod
 					GetProperties = moSettings.nPeriod
 					
-				Case ZenveLor.enuGraphProperty2.enuCompression
+				Case ZenveLor.enuGraphProp.enuGraphPropDataCompression
 					GetProperties = moSettings.nCompression
 					
-				Case ZenveLor.enuGraphProperty2.enuPeriodTPExchange
+				Case ZenveLor.enuGraphProp.enuGraphTPExchange
 					GetProperties = moSettings.sTPExchange
 					
-				Case ZenveLor.enuGraphProperty2.enuShowAcrossTimeFrames
+				Case ZenveLor.enuGraphProp.enuGraphPropShowAcrossAllTimeframes
 					GetProperties = moSettings.bShowAcrossTimeframes
 					
 				' Unknown property ids return 0.
@@ -482,7 +482,7 @@ Public Class CDrawPitchfork
 				If moPCD.GetDefaultSettings(moSettings.GraphType, YHTraceVar) Then
 					SetDefaultSettings(YHTraceVar)
 				Else
-					moSettings.nColor = moPCD.Palette(ZenveLor.enuPCDPalette.enuPaletteAlertColor)
+					moSettings.nColor = moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGraphAlert)
 				End If
 				
 				moSettings.nPeriod = moDP.Periodicity
@@ -709,61 +709,61 @@ Public Class CDrawPitchfork
 		Try
 			Select Case nPropId
 				
-				Case ZenveLor.enuGraphProperty.enuStyle
+				Case ZenveLor.enuPitchforkProp.enuLinePropLinetyle
 					moSettings.nStyle = CType(CInt(Value), ZenveLor.enuLineStyle)
 					
-				Case ZenveLor.enuGraphProperty.enuWidth
+				Case ZenveLor.enuPitchforkProp.enuLinePropLineWidth
 					moSettings.nWidth = CShort(Value)
 					
-				Case ZenveLor.enuGraphProperty.enuColor
+				Case ZenveLor.enuPitchforkProp.enuLinePropLineColor
 					moSettings.nColor = CInt(Value)
 					
-				Case ZenveLor.enuGraphProperty.enuStartDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate1
 					' Date properties are ignored until data is attached, because the conversion
 					' needs it.
 					If Not moDP Is Nothing Then
 						mfX1 = CSng(modGraphMain.ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression))
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuMidDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate2
 					If Not moDP Is Nothing Then
 						mfX2 = CSng(modGraphMain.ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression))
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuEndDate
+				Case ZenveLor.enuPitchforkProp.enuLinePropDate3
 					If Not moDP Is Nothing Then
 						mfX3 = CSng(modGraphMain.ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression))
 					End If
 					
-				Case ZenveLor.enuGraphProperty.enuStartY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice1
 					mfY1 = CSng(Value)
 					
-				Case ZenveLor.enuGraphProperty.enuMidY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice2
 					mfY2 = CSng(Value)
 					
-				Case ZenveLor.enuGraphProperty.enuEndY
+				Case ZenveLor.enuPitchforkProp.enuLinePropPrice3
 					mfY3 = CSng(Value)
 					
-				Case ZenveLor.enuGraphProperty.enuTag
+				Case ZenveLor.enuPitchforkProp.enuLinePropTag
 					moSettings.lTag = CInt(Value)
 					
 					'Common GraphBase2 Settings
-				Case ZenveLor.enuGraphProperty2.enuGraphType
+				Case ZenveLor.enuGraphProp.enuGraphType
 					moSettings.GraphType = CType(CInt(Value), ZenveLor.enuGraphType)
 					
-				Case ZenveLor.enuGraphProperty2.enuChartZone
+				Case ZenveLor.enuGraphProp.enuGraphPropChartZone
 					moSettings.nChartZone = CType(CInt(Value), ZenveLor.enuPCDChartZone)
 					
-				Case ZenveLor.enuGraphProperty2.enuPeriod
+				Case ZenveLor.enuGraphProp.enuGraphPropDataPeriod
 					moSettings.nPeriod = CType(CInt(Value), ZenveLor.enuPeriodicity)
 					
-				Case ZenveLor.enuGraphProperty2.enuCompression
+				Case ZenveLor.enuGraphProp.enuGraphPropDataCompression
 					moSettings.nCompression = CShort(Value)
 					
-				Case ZenveLor.enuGraphProperty2.enuPeriodTPExchange
+				Case ZenveLor.enuGraphProp.enuGraphTPExchange
 					moSettings.sTPExchange = CStr(Value)
 					
-				Case ZenveLor.enuGraphProperty2.enuShowAcrossTimeFrames
+				Case ZenveLor.enuGraphProp.enuGraphPropShowAcrossAllTimeframes
 					moSettings.bShowAcrossTimeframes = CBool(Value)
 					' Only this property notifies the host from here.
 					bChanged = True

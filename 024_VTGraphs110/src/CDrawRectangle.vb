@@ -163,6 +163,13 @@ Imports VelnoMex.modGraphUtils
     ''' Property ids are shared with SetProperties. Ids 103 and 104 return corner dates, which fall
     ''' back to Now when there is no data provider.
     ''' </summary>
+    ''' <summary>
+    ''' The points that place the graph, as X (TBO) and Y (price) pairs.
+    ''' </summary>
+    Private Function GraphPoints() As Single()
+        Return New Single() {mfX1, mfY1, mfX2, mfY2}
+    End Function
+
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
         Dim zsNativeStack As String = String.Empty
 

@@ -99,7 +99,7 @@ Public Class CDrawRegressionChannel
             nLineStyle = moSettings.lLineStyle
 
             ' Draw the main line
-            moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdNotXOR, enuPCDDrawMode.pcdNotCopy), enuPCDDrawMode)
+            moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nLineStyle
@@ -120,7 +120,7 @@ Public Class CDrawRegressionChannel
             moPCD.Line(CType(0, Short), mfX1, dYStart + fDHigh, mfX2, dYEnd + fDHigh, moSettings.lColor)
 
             ' Only DrawMode is captured beforehand and restored. DrawScale is reset to 0 here.
-            moPCD.DrawScale = CType(0, enuScale)
+            moPCD.DrawScale = 0
 
 
             ' Restore style of PCD
@@ -280,7 +280,7 @@ Public Class CDrawRegressionChannel
                 If moPCD.GetDefaultSettings(moSettings.GraphType, vDXYArr) Then
                     SetDefaultSettings(vDXYArr)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.pcdPalOverlayCycle1)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalOverlayplot)
                 End If
 
                 moSettings.nPeriod = moDP.Periodicity
@@ -753,7 +753,7 @@ Public Class CDrawRegressionChannel
 
             Try
 
-                Type = enuGraphType.enuTrendChannel
+                Type = enuGraphType.enuGraphTypeRegressionChannel
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
@@ -833,22 +833,22 @@ Public Class CDrawRegressionChannel
         nLineStyle = moPCD.LineStyle
         nLineWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdNotXOR, enuPCDDrawMode.pcdNotCopy), enuPCDDrawMode)
-        moPCD.LineStyle = enuLineStyle.lsDefault
+        moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = CType(1, Short)
 
         moPCD.ForeColor = moSettings.lColor
         ' Scale 0 is used here because the marker coordinates are already in device pixels.
-        moPCD.DrawScale = CType(0, enuScale)
+        moPCD.DrawScale = 0
 
         ' Start point:
-        moPCD.Line(CType(enuLineStyle.lsCircle, Short), fDevX1 - 3, fDevY1 - 3, _
+        moPCD.Line(CType(enuLineFlags.B, Short), fDevX1 - 3, fDevY1 - 3, _
                     fDevX1 + 3, fDevY1 + 3, _
                     HighLightColor(moPCD.BackColor))
         ' A price line has only one meaningful point, so it gets no end marker.
-        If (moSettings.GraphType <> enuGraphType.enuPriceLine) Then
+        If (moSettings.GraphType <> enuGraphType.enuGraphTypeSupport) Then
             ' End point:
-            moPCD.Line(CType(enuLineStyle.lsCircle, Short), fDevX2 - 3, fDevY2 - 3, _
+            moPCD.Line(CType(enuLineFlags.B, Short), fDevX2 - 3, fDevY2 - 3, _
                         fDevX2 + 3, fDevY2 + 3, _
                         HighLightColor(moPCD.BackColor))
         End If

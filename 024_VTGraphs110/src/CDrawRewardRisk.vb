@@ -91,25 +91,25 @@ Imports VelnoMex
         Dim sNativeInfo As String = String.Empty
         Try
             Select Case nPropId
-                Case CGraphBase.enuGraphBaseProp.enuLineStyle : GetProperties = moSettings.lLineStyle
-                Case CGraphBase.enuGraphBaseProp.enuLineWidth : GetProperties = moSettings.lLineWidth
-                Case CGraphBase.enuGraphBaseProp.enuGraphColor : GetProperties = moSettings.lColor
-                Case CGraphBase.enuGraphBaseProp.enuGraphTag : GetProperties = moSettings.lTag
+                Case enuTrendlineProp.enuLinePropStyle : GetProperties = moSettings.lLineStyle
+                Case enuTrendlineProp.enuLinePropWidth : GetProperties = moSettings.lLineWidth
+                Case enuTrendlineProp.enuLinePropColor : GetProperties = moSettings.lColor
+                Case enuTrendlineProp.enuLinePropTag : GetProperties = moSettings.lTag
                 ' With no data provider, X reads back as the current time.
-                Case CGraphBase.enuGraphBaseProp.enuGraphX1 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else GetProperties = Now
-                Case CGraphBase.enuGraphBaseProp.enuGraphX2 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else GetProperties = Now
-                Case CGraphBase.enuGraphBaseProp.enuGraphY1 : GetProperties = mfY1
-                Case CGraphBase.enuGraphBaseProp.enuGraphY2 : GetProperties = mfY2
-                Case CGraphBase.enuGraphBaseProp.enuGraphChartZone : GetProperties = moSettings.nChartZone
-                Case CGraphBase.enuGraphBaseProp.enuGraphPeriodicity : GetProperties = moSettings.nPeriod
-                Case CGraphBase.enuGraphBaseProp.enuGraphCompression : GetProperties = moSettings.nCompression
-                Case CGraphBase.enuGraphBaseProp.enuGraphTPExchange : GetProperties = moSettings.sTPExchange
-                Case CGraphBase.enuGraphBaseProp.enuGraphShowAcrossTimeframes : GetProperties = moSettings.bShowAcrossTimeframes
-                Case CGraphBase.enuGraphBaseProp.enuTrendLineExtend : GetProperties = moSettings.bExtendLines
-                Case CGraphBase.enuGraphBaseProp.enuTrendLinePriceLabels : GetProperties = moSettings.bPriceLabels
-                Case CGraphBase.enuGraphBaseProp.enuTrendLineWidth : GetProperties = moSettings.fWidth
+                Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else GetProperties = Now
+                Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then GetProperties = ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else GetProperties = Now
+                Case enuTrendlineProp.enuLinePropPrice1 : GetProperties = mfY1
+                Case enuTrendlineProp.enuLinePropPrice2 : GetProperties = mfY2
+                Case enuGraphProp.enuGraphPropChartZone : GetProperties = moSettings.nChartZone
+                Case enuGraphProp.enuGraphPropDataPeriod : GetProperties = moSettings.nPeriod
+                Case enuGraphProp.enuGraphPropDataCompression : GetProperties = moSettings.nCompression
+                Case enuGraphProp.enuGraphTPExchange : GetProperties = moSettings.sTPExchange
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : GetProperties = moSettings.bShowAcrossTimeframes
+                Case CDrawEights.enuEightsProp.enuEightsPropExtendLines : GetProperties = moSettings.bExtendLines
+                Case CDrawEights.enuEightsProp.enuEightsPropPriceLabels : GetProperties = moSettings.bPriceLabels
+                Case CDrawEights.enuEightsProp.enuEightsPropWidth : GetProperties = moSettings.fWidth
                 Case enuRewardRiskProp.enuRewardRiskPropRatio : GetProperties = moSettings.fRatio
-                Case CGraphBase.enuGraphBaseProp.enuGraphScaleInvestingMin, CGraphBase.enuGraphBaseProp.enuGraphScaleTradingMin
+                Case CDrawEights.enuScaleType.enuScaleTypeAbsValue, CDrawEights.enuScaleType.enuScaleTypePercentage
                     GetProperties = moSettings.nScaleType
                 Case Else : GetProperties = 0
             End Select
@@ -123,26 +123,26 @@ Imports VelnoMex
         Dim bChanged As Boolean
         Try
             Select Case nPropID
-                Case CGraphBase.enuGraphBaseProp.enuLineStyle : moSettings.lLineStyle = Value
-                Case CGraphBase.enuGraphBaseProp.enuLineWidth : moSettings.lLineWidth = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphColor : moSettings.lColor = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphTag : moSettings.lTag = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphX1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case CGraphBase.enuGraphBaseProp.enuGraphX2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case CGraphBase.enuGraphBaseProp.enuGraphY1 : mfY1 = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphY2 : mfY2 = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphChartZone : moSettings.nChartZone = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphPeriodicity : moSettings.nPeriod = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphCompression : moSettings.nCompression = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphTPExchange : moSettings.sTPExchange = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphShowAcrossTimeframes
+                Case enuTrendlineProp.enuLinePropStyle : moSettings.lLineStyle = Value
+                Case enuTrendlineProp.enuLinePropWidth : moSettings.lLineWidth = Value
+                Case enuTrendlineProp.enuLinePropColor : moSettings.lColor = Value
+                Case enuTrendlineProp.enuLinePropTag : moSettings.lTag = Value
+                Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
+                Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
+                Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = Value
+                Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = Value
+                Case enuGraphProp.enuGraphPropChartZone : moSettings.nChartZone = Value
+                Case enuGraphProp.enuGraphPropDataPeriod : moSettings.nPeriod = Value
+                Case enuGraphProp.enuGraphPropDataCompression : moSettings.nCompression = Value
+                Case enuGraphProp.enuGraphTPExchange : moSettings.sTPExchange = Value
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = Value
                     bChanged = True
-                Case CGraphBase.enuGraphBaseProp.enuTrendLineExtend : moSettings.bExtendLines = Value
-                Case CGraphBase.enuGraphBaseProp.enuTrendLinePriceLabels : moSettings.bPriceLabels = Value
-                Case CGraphBase.enuGraphBaseProp.enuTrendLineWidth : moSettings.fWidth = Value
+                Case CDrawEights.enuEightsProp.enuEightsPropExtendLines : moSettings.bExtendLines = Value
+                Case CDrawEights.enuEightsProp.enuEightsPropPriceLabels : moSettings.bPriceLabels = Value
+                Case CDrawEights.enuEightsProp.enuEightsPropWidth : moSettings.fWidth = Value
                 Case enuRewardRiskProp.enuRewardRiskPropRatio : moSettings.fRatio = Value
-                Case CGraphBase.enuGraphBaseProp.enuGraphScaleInvestingMin, CGraphBase.enuGraphBaseProp.enuGraphScaleTradingMin
+                Case CDrawEights.enuScaleType.enuScaleTypeAbsValue, CDrawEights.enuScaleType.enuScaleTypePercentage
                     moSettings.nScaleType = Value
             End Select
             ' Only a change to ShowAcrossTimeframes raises GraphChange. X values arrive as dates
@@ -275,7 +275,7 @@ Imports VelnoMex
                 If moPCD.GetDefaultSettings(enuGraphType.enuGraphTypeRewardRisk, Settings) Then
                     Call SetDefaultSettings(Settings)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPaletteTradingPeriod)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
                 moSettings.nPeriod = moDP.Periodicity
                 moSettings.nCompression = moDP.Compression
@@ -357,7 +357,7 @@ Imports VelnoMex
             moPCD.DrawScale = mlScale    ' Draw values using the specified scale
             ' While dragging, the XOR pen lets the next identical Draw erase this one. Otherwise
             ' the copy pen paints normally.
-            lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDMXorPen, enuPCDDrawMode.enuPCDDMCopyPen)
+            lDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.ForeColor = moSettings.lColor
             moPCD.DrawMode = lDrawMode
             moPCD.LineStyle = moSettings.lLineStyle
@@ -372,7 +372,7 @@ Imports VelnoMex
             ' fWidth past the rightmost of entry, stop and target, but never past the right edge.
             ' For example, X1 10, X2 12, target 15 and width 5 end at 20.
             fRewardX = IIf(moSettings.bExtendLines, fRXDev, Math.Min(Math.Max(mfXR, Math.Max(mfX1, mfX2)) + moSettings.fWidth, fRXDev))
-            Call MyBase.DrawTrendLine(enuGraphType.enuGraphTypeTrendLine, moPCD, fOri_X, fOri_Y, fWidth, fHeight, mfX2, mfY2, mfXR, mfYR, enuLineStyle.enuBSSolid, moSettings.lColor)
+            Call MyBase.DrawTrendLine(enuGraphType.enuGraphTypeSegment, moPCD, fOri_X, fOri_Y, fWidth, fHeight, mfX2, mfY2, mfXR, mfYR, enuLineStyle.enuLineStyleSolid, moSettings.lColor)
             moPCD.Line(0, mfX2, mfY2, fRewardX, mfY2, lRed)
             If moSettings.bPriceLabels Then
                 If moSettings.nScaleType = 12 Then
@@ -737,8 +737,8 @@ Imports VelnoMex
         lPreviousDrawMode = moPCD.DrawMode ' Remember current draw mode
         nLineStyle = moPCD.LineStyle
         nLineWidth = moPCD.LineWidth
-        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDMXorPen, enuPCDDrawMode.enuPCDDMCopyPen)
-        moPCD.LineStyle = enuLineStyle.enuBSSolid
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0
@@ -935,7 +935,7 @@ setall:
         fnewX = moPCD.XUserToDev(fX - lXOffset, mlScale)
         fNewY = moPCD.YUserToDev(fY + lYOffset, mlScale)
 
-        moPCD.Text(sLabel, fnewX, fNewY, 0, 0, , , enuTextFormat.enuPCDTextBColor)
+        moPCD.Text(sLabel, fnewX, fNewY, 0, 0, Nothing, Nothing, enuTextFormat.enuTextFormatLeftTop)
         moPCD.DrawScale = lOldDrawScale
     End Sub
 

@@ -21,7 +21,7 @@ Friend Class CDrawSettingsAlert
     '==================================================================
 
     Sub New()
-        mnGraphType = enuGraphType.grAlert
+        mnGraphType = enuGraphType.enuGraphTypeAlert
         lTag = -1
         mnVersion = VERSION_1
         ' BinaryWriter.Write throws on a null string, so the exchange starts empty. An empty
@@ -68,7 +68,7 @@ Friend Class CDrawSettingsAlert
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grAlert)
+        Return (mnGraphType = enuGraphType.enuGraphTypeAlert)
     End Function
 
 

@@ -20,7 +20,7 @@ Friend Class CDrawSettingsArrow
     '==================================================================
 
     Sub New()
-        mnGraphType = enuGraphType.grArrow
+        mnGraphType = enuGraphType.enuGraphTypeArrow
         mnVersion = VERSION_1
         lTag = -1
         sTPExchange = ""
@@ -64,7 +64,7 @@ Friend Class CDrawSettingsArrow
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grArrow)
+        Return (mnGraphType = enuGraphType.enuGraphTypeArrow)
     End Function
 
 

@@ -21,7 +21,7 @@ Friend Class CDrawSettingsCycleLines
 
 
     Sub New()
-        mnGraphType = enuGraphType.grCycleLines
+        mnGraphType = enuGraphType.enuGraphTypeCycleLines
         mnVersion = VERSION_1
         lTag = -1
         sTPExchange = ""
@@ -64,7 +64,7 @@ Friend Class CDrawSettingsCycleLines
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grCycleLines)
+        Return (mnGraphType = enuGraphType.enuGraphTypeCycleLines)
     End Function
 
 

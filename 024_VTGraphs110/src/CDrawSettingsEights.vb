@@ -32,13 +32,13 @@ Friend Class CDrawSettingsEights
 
 
     Sub New()
-        mnGraphType = enuGraphType.grEights
+        mnGraphType = enuGraphType.enuGraphTypeEights
         lTag = -1
         nDivideBy = 8
         fWidth = 0.0!
         bExtendLines = False
         bPriceLabels = True
-        nScaleType = enuPriceScaleType.pscSemilogarithmic
+        nScaleType = CDrawEights.enuScaleType.enuScaleTypeAbsValue
         mnVersion = VERSION_1
         ' This later assignment is the one that holds, so a new object starts with width 14, not
         ' 0.
@@ -48,7 +48,7 @@ Friend Class CDrawSettingsEights
         ' New eights have alerts enabled by default and compute the alert line automatically.
         bAutoCalcAlert = True
         'default to original setting of 7
-        nSubType = enuEightSubType.stLineWithEights
+        nSubType = enuGraphType.enuGraphTypeEights
         sTPExchange = ""
         bShowAcrossTimeframes = True
     End Sub
@@ -84,7 +84,7 @@ Friend Class CDrawSettingsEights
         bShowAcrossTimeframes = (oReader.ReadInt16() <> 0)
         ' A stored subtype of 0 is treated as unset and replaced by the default, so a loaded
         ' subtype is never 0.
-        If nSubType = 0 Then nSubType = enuEightSubType.stLineWithEights
+        If nSubType = 0 Then nSubType = enuGraphType.enuGraphTypeEights
     End Sub
 
     ' ===============================================================
@@ -115,7 +115,7 @@ Friend Class CDrawSettingsEights
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grEights) Or (mnGraphType = enuGraphType.grGlobalEights)
+        Return (mnGraphType = enuGraphType.enuGraphTypeEights) Or (mnGraphType = enuGraphType.enuGraphTypeFibonacciRetracement)
     End Function
 
 

@@ -59,9 +59,9 @@ Public Class CDrawSettingsEllipse
         ' The graph type must agree with the Arc flag: an arc accepts only grEllipseArc, and a
         ' plain ellipse accepts only grEllipse.
         If mbArc Then 'arc
-            Return (mnGraphType = enuGraphType.grEllipseArc)
+            Return (mnGraphType = enuGraphType.enuGraphTypeArc)
         Else 'ellipse
-            Return (mnGraphType = enuGraphType.grEllipse)
+            Return (mnGraphType = enuGraphType.enuGraphTypeEllipse)
         End If
     End Function
 
@@ -86,7 +86,7 @@ Public Class CDrawSettingsEllipse
         Set(value As Boolean)
             mbArc = value
             If mbArc Then
-                mnGraphType = enuGraphType.grEllipseArc
+                mnGraphType = enuGraphType.enuGraphTypeArc
             End If
         End Set
     End Property

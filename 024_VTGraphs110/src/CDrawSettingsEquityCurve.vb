@@ -24,19 +24,19 @@ Public Class CDrawSettingsEquityCurve
 
     Private Function DefaultColor(ByVal nMethod As Integer) As Integer
         Select Case nMethod
-            Case enuEquityCurveMethods.Method_SiN
+            Case 0
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Blue.ToArgb)
-            Case enuEquityCurveMethods.Method_AsN
+            Case 1
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Fuchsia.ToArgb)
-            Case enuEquityCurveMethods.Method_MoN
+            Case 2
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Maroon.ToArgb)
-            Case enuEquityCurveMethods.Method_EoN
+            Case 3
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.DarkGreen.ToArgb)
-            Case enuEquityCurveMethods.Method_BkN
+            Case 4
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Crimson.ToArgb)
-            Case enuEquityCurveMethods.Method_HiN
+            Case 5
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Orange.ToArgb)
-            Case enuEquityCurveMethods.Method_ToN
+            Case 6
                 ' Custom color given as a signed 32-bit ARGB value.
                 DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.FromArgb(-8339408).ToArgb)
             Case Else
@@ -157,7 +157,7 @@ Public Class CDrawSettingsEquityCurve
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grEquityCurve)
+        Return (mnGraphType = enuGraphType.enuGraphTypeEquityCurve)
     End Function
 
 

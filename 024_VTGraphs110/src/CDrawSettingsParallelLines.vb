@@ -28,7 +28,7 @@ Friend Class CDrawSettingsParallelLines
 #Region "Constructor"
     Public Sub New()
         MyBase.New()
-        mnGraphType = enuGraphType.CDRAW_GRAPH_PARALLEL_LINES
+        mnGraphType = enuGraphType.enuGraphTypeParallelLines
         mnVersion = CURRENT_VERSION
         lTag = -1
         bShowAcrossTimeframes = True
@@ -76,7 +76,7 @@ Friend Class CDrawSettingsParallelLines
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        CheckGraphType = (mnGraphType = enuGraphType.CDRAW_GRAPH_PARALLEL_LINES)
+        CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeParallelLines)
     End Function
 
 #End Region

@@ -94,7 +94,7 @@ Public Class CDrawSettingsPitchfork
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_PITCHFORK)
+        Return (mnGraphType = enuGraphType.enuGraphTypePitchfork)
     End Function
 #End Region
 

@@ -62,9 +62,9 @@ Public Class CDrawSettingsRectangle
     ''' </summary>
     Protected Overrides Function CheckGraphType() As Boolean
         'Rectangles and In Range Rectangles have different graph types.
-        If (mbInRange) AndAlso (mnGraphType = enuGraphType.CDRAW_GRAPH_INRANGE_RECTANGLE) Then
+        If (mbInRange) AndAlso (mnGraphType = enuGraphType.enuGraphTypeInsideRange) Then
             CheckGraphType = True
-        ElseIf Not (mbInRange) AndAlso (mnGraphType = enuGraphType.CDRAW_GRAPH_RECTANGLE) Then
+        ElseIf Not (mbInRange) AndAlso (mnGraphType = enuGraphType.enuGraphTypeRectangle) Then
             CheckGraphType = True
         Else
             CheckGraphType = False
@@ -89,7 +89,7 @@ Public Class CDrawSettingsRectangle
             ' was, so an earlier in-range type then fails CheckGraphType.
             mbInRange = value
             If mbInRange Then
-                mnGraphType = enuGraphType.CDRAW_GRAPH_INRANGE_RECTANGLE
+                mnGraphType = enuGraphType.enuGraphTypeInsideRange
             End If
 
         End Set

@@ -30,7 +30,7 @@ Friend Class CDrawSettingsRegressionChannel
 
         MyBase.New()
 
-        mnGraphType = enuGraphType.CDRAW_GRAPH_REGRESSION_CHANNEL
+        mnGraphType = enuGraphType.enuGraphTypeRegressionChannel
         mnVersion = CURRENT_VERSION
         bShowAcrossTimeframes = True
         lTag = -1
@@ -81,7 +81,7 @@ Friend Class CDrawSettingsRegressionChannel
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        CheckGraphType = (mnGraphType = enuGraphType.CDRAW_GRAPH_REGRESSION_CHANNEL)
+        CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeRegressionChannel)
     End Function
 
 #End Region

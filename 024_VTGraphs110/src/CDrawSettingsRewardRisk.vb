@@ -33,7 +33,7 @@ Friend Class CDrawSettingsRewardRisk
 
         MyBase.New()
 
-        mnGraphType = enuGraphType.CDRAW_GRAPH_REWARD_RISK
+        mnGraphType = enuGraphType.enuGraphTypeRewardRisk
         lTag = -1
         bExtendLines = False
         bPriceLabels = True
@@ -75,7 +75,7 @@ Friend Class CDrawSettingsRewardRisk
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_REWARD_RISK)
+        Return (mnGraphType = enuGraphType.enuGraphTypeRewardRisk)
     End Function
 
 #End Region

@@ -32,7 +32,7 @@ Friend Class CDrawSettingsSignal
 
         MyBase.New()
 
-        mnGraphType = enuGraphType.CDRAW_GRAPH_SIGNAL
+        mnGraphType = enuGraphType.enuGraphTypeSignal
         lTag = -1
         mnVersion = CURRENT_VERSION
         fWidth = 1
@@ -72,7 +72,7 @@ Friend Class CDrawSettingsSignal
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_SIGNAL)
+        Return (mnGraphType = enuGraphType.enuGraphTypeSignal)
     End Function
 
 #End Region

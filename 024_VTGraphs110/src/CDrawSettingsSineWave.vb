@@ -74,7 +74,7 @@ Public Class CDrawSettingsSineWave
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_SINE_WAVE)
+        Return (mnGraphType = enuGraphType.enuGraphTypeSineWave)
     End Function
 #End Region
 End Class

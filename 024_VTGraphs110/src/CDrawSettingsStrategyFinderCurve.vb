@@ -186,7 +186,7 @@ Public Class CDrawSettingsStrategyFinderCurve
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_STRATEGY_FINDER_CURVE)
+        Return (mnGraphType = enuGraphType.enuGraphTypeStrategyFinderCurve)
     End Function
 #End Region
 

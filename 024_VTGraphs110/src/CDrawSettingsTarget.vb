@@ -49,7 +49,7 @@ Public Class CDrawSettingsTarget
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.CDRAW_GRAPH_TARGET)
+        Return (mnGraphType = enuGraphType.enuGraphTypeTarget)
     End Function
 
 #End Region

@@ -26,7 +26,7 @@ Friend Class CDrawSettingsTironeLevels
 
     Public Sub New()
         MyBase.New()
-        mnGraphType = enuGraphType.CDRAW_GRAPH_TIRONE
+        mnGraphType = enuGraphType.enuGraphTypeTironeLevels
         mnVersion = CURRENT_VERSION
         lTag = -1
         ' Set to an empty string, not Nothing, because ToBinary writes it with
@@ -71,7 +71,7 @@ Friend Class CDrawSettingsTironeLevels
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        CheckGraphType = (mnGraphType = enuGraphType.CDRAW_GRAPH_TIRONE)
+        CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeTironeLevels)
     End Function
 
 #End Region

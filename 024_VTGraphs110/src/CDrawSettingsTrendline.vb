@@ -34,7 +34,7 @@ Friend Class CDrawSettingsTrendline
 #Region "Constructor"
     Public Sub New()
         MyBase.New()
-        mnGraphType = enuGraphType.CDRAW_GRAPH_TRENDLINE
+        mnGraphType = enuGraphType.enuGraphTypeSegment
         bAlert = False
         bShowAcrossTimeframes = True
         lTag = -1
@@ -70,8 +70,8 @@ Friend Class CDrawSettingsTrendline
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        CheckGraphType = (mnGraphType = enuGraphType.CDRAW_GRAPH_TRENDLINE) Or (mnGraphType = enuGraphType.CDRAW_GRAPH_TRENDLINE_SUPPORT) _
-        Or (mnGraphType = enuGraphType.CDRAW_GRAPH_TRENDLINE_RESISTANCE) Or (mnGraphType = enuGraphType.CDRAW_GRAPH_TRENDLINE_ACCUMULATION_DISTRIBUTION)
+        CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeSegment) Or (mnGraphType = enuGraphType.enuGraphTypeSupport) _
+        Or (mnGraphType = enuGraphType.enuGraphTypeRay) Or (mnGraphType = enuGraphType.enuGraphTypeLine)
     End Function
 #End Region
 

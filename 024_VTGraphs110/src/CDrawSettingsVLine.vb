@@ -26,7 +26,7 @@ Friend Class CDrawSettingsVLine
 
         MyBase.New()
 
-        mnGraphType = enuGraphType.CDRAW_GRAPH_VLINE
+        mnGraphType = enuGraphType.enuGraphTypeVLine
         mnVersion = CURRENT_VERSION
         lTag = -1
         ' Set to an empty string, not Nothing, so ToBinary can write it.
@@ -76,7 +76,7 @@ Friend Class CDrawSettingsVLine
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        CheckGraphType = (mnGraphType = enuGraphType.CDRAW_GRAPH_VLINE)
+        CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeVLine)
     End Function
 #End Region
 

@@ -364,11 +364,11 @@ Public Class CDrawSignal
 
             'Set default DrawMode Style
             moPCD.DrawScale = 0
-            moPCD.LineStyle = enuLineStyle.enuLSSolid
+            moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
             ' While a drag is running, drawing inverts, so drawing the same shape again removes
             ' it. MouseUp relies on this to erase the drag image. In this mode the device points
             ' set by MouseMove are used as they are, not recomputed.
-            nNewMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuDMInvert, enuPCDDrawMode.enuDMCopy), enuPCDDrawMode)
+            nNewMode = DirectCast(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
             moPCD.DrawMode = nNewMode
             moPCD.UseClip = Not moSettings.bNoClip
             moPCD.LineWidth = 1
@@ -397,7 +397,7 @@ Public Class CDrawSignal
             End If
             ' Buy long and sell short get a white outer line around an edge in the inverted
             ' background colour, so the marker shows on light and dark backgrounds.
-            If moSettings.nSignal = enuSignals.enuSignalBuyLong Or moSettings.nSignal = enuSignals.enuSignalSellShort Then
+            If moSettings.nSignal = enuSignals.enuSignalsLong Or moSettings.nSignal = enuSignals.enuSignalsShort Then
                 lLineColor = &HFFFFFF
             Else
                 lLineColor = ColorTranslator.ToOle(GetLineColor(moSettings.nSignal))
@@ -451,7 +451,7 @@ Public Class CDrawSignal
 
             'Check if signal was indeed selected
             nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, True)
-            If CInt(nButton) And CInt(enuMouseButtons.enuLeftDown) Then
+            If CInt(nButton) And CInt(enuMouseButtons.enuLeftButton) Then
                 'Store current geometry
                 mfX1Orig = mfX1
                 ' MouseUp raises GraphChange only when X1, Y1 or the width differ from this
@@ -705,8 +705,8 @@ Public Class CDrawSignal
         nOldMode = moPCD.DrawMode
         nOldStyle = moPCD.LineStyle
         nOldWidth = moPCD.LineWidth
-        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDMInvert, enuPCDDrawMode.enuDMCopy)
-        moPCD.LineStyle = enuLineStyle.enuLSSolid
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         lColor = HighLightColor(moPCD.BackColor)
         moPCD.ForeColor = lColor
@@ -756,11 +756,11 @@ Public Class CDrawSignal
     ''' </summary>
     Private Function GetFillColor(ByVal nSignal As enuSignals) As Color
         Select Case nSignal
-            Case enuSignals.enuSignalBuyLong
+            Case enuSignals.enuSignalsLong
                 GetFillColor = ColorTranslator.FromOle(RGB(0, 192, 0))
-            Case enuSignals.enuSignalSellShort
-                GetFillColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalKeyDown))
-            Case enuSignals.enuSignalBuyCover, enuSignals.enuSignalSellLong
+            Case enuSignals.enuSignalsShort
+                GetFillColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalSigShort))
+            Case enuSignals.enuSignalsReinforcingLong, enuSignals.enuSignalsReinforcingShort
                 GetFillColor = Color.White
         End Select
     End Function
@@ -769,11 +769,11 @@ Public Class CDrawSignal
         Dim col As Integer
         Dim colTmp As Integer
         Select Case nSignal
-            Case enuSignals.enuSignalBuyCover
-                GetLineColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalUp))
-            Case enuSignals.enuSignalSellLong
-                GetLineColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalKeyDown))
-            Case enuSignals.enuSignalBuyLong, enuSignals.enuSignalSellShort
+            Case enuSignals.enuSignalsReinforcingLong
+                GetLineColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalSigLong))
+            Case enuSignals.enuSignalsReinforcingShort
+                GetLineColor = ColorTranslator.FromOle(moPCD.Palette(enuPCDPalette.enuPalSigShort))
+            Case enuSignals.enuSignalsLong, enuSignals.enuSignalsShort
                 'Invert graph background
                 colTmp = moPCD.Palette(enuPCDPalette.enuPalBackGround) And &HFF000000
                 col = (moPCD.Palette(enuPCDPalette.enuPalBackGround) And &HFFFFFF)
@@ -834,7 +834,7 @@ Public Class CDrawSignal
     ''' Buy long and buy cover give +1; every other value, including unlisted ones, gives -1.
     ''' </summary>
     Private Function SigSign(ByVal nSignal As enuSignals) As Single
-        SigSign = CSng(IIf(nSignal = enuSignals.enuSignalBuyLong Or nSignal = enuSignals.enuSignalBuyCover, 1, -1))
+        SigSign = CSng(IIf(nSignal = enuSignals.enuSignalsLong Or nSignal = enuSignals.enuSignalsReinforcingLong, 1, -1))
     End Function
 
 #End Region

@@ -8,8 +8,6 @@ Imports VTGraphs110.modGraphMain
 ''' COM-visible drawing object for a sine wave between two chart points. In memory X is held in TBO
 ''' units and Y in price units; saved settings hold X as dates instead.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
-<Guid("2D727F82-290F-4F46-8F85-6CD4BCE2D236")> _
 <ComClass("2D727F82-290F-4F46-8F85-6CD4BCE2D236", "B9EADB90-455F-4D83-831F-C3B67E6A16BC")> _
 Public Class CDrawSineWave
     Inherits CGraphBase
@@ -96,7 +94,7 @@ Public Class CDrawSineWave
             nDrawMode = moPCD.DrawMode
             lStyle = moSettings.lLineStyle
             'Set line attributes
-            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeXorPen, enuPCDDrawMode.enuPCDDrawModeCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = lStyle
@@ -104,7 +102,7 @@ Public Class CDrawSineWave
             'Draw real line
             moPCD.SineWave(mfX1, mfY1, mfX2, mfY2, moSettings.fAmplitude, moSettings.fFrequency, lStyle, moSettings.lColor, 0, 0, 0)
             If mbSelected Then
-                moPCD.LineStyle = enuLineStyle.enuLineSolid
+                moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
                 moPCD.Line(0, mfX1, mfY1, mfX2, mfY2, moSettings.lColor)
             End If
             'Set back to original values before leaving
@@ -121,21 +119,21 @@ Public Class CDrawSineWave
         Dim sStack As String = String.Empty
         Try
             Select Case nPropId
-                Case enuGraphPropertiesSineWave.LineStyleProperty : Return moSettings.lLineStyle
-                Case enuGraphPropertiesSineWave.LineWidthProperty : Return moSettings.lLineWidth
-                Case enuGraphPropertiesSineWave.ColorProperty : Return moSettings.lColor
+                Case enuTrendlineProp.enuLinePropStyle : Return moSettings.lLineStyle
+                Case enuTrendlineProp.enuLinePropWidth : Return moSettings.lLineWidth
+                Case enuTrendlineProp.enuLinePropColor : Return moSettings.lColor
                 ' X is reported as a date. Without a data source the current time is returned.
-                Case enuGraphPropertiesSineWave.X1Property : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now()
-                Case enuGraphPropertiesSineWave.X2Property : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now()
-                Case enuGraphPropertiesSineWave.Y1Property : Return mfY1
-                Case enuGraphPropertiesSineWave.Y2Property : Return mfY2
-                Case enuGraphPropertiesSineWave.TagProperty : Return moSettings.lTag
-                Case enuGraphProperties.TypeProperty : Return moSettings.GraphType
-                Case enuGraphProperties.ChartZoneProperty : Return moSettings.nChartZone
-                Case enuGraphProperties.PeriodProperty : Return moSettings.nPeriod
-                Case enuGraphProperties.CompressionProperty : Return moSettings.nCompression
-                Case enuGraphProperties.ExchangeProperty : Return moSettings.sTPExchange
-                Case enuGraphProperties.ShowAcrossTimeframesProperty : Return moSettings.bShowAcrossTimeframes
+                Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now()
+                Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now()
+                Case enuTrendlineProp.enuLinePropPrice1 : Return mfY1
+                Case enuTrendlineProp.enuLinePropPrice2 : Return mfY2
+                Case enuTrendlineProp.enuLinePropTag : Return moSettings.lTag
+                Case enuGraphProp.enuGraphType : Return moSettings.GraphType
+                Case enuGraphProp.enuGraphPropChartZone : Return moSettings.nChartZone
+                Case enuGraphProp.enuGraphPropDataPeriod : Return moSettings.nPeriod
+                Case enuGraphProp.enuGraphPropDataCompression : Return moSettings.nCompression
+                Case enuGraphProp.enuGraphTPExchange : Return moSettings.sTPExchange
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : Return moSettings.bShowAcrossTimeframes
                 ' Unknown property ids return 0.
                 Case Else : Return 0
             End Select
@@ -201,7 +199,7 @@ Public Class CDrawSineWave
                 If moPCD.GetDefaultSettings(moSettings.GraphType, oVal) Then
                     SetDefaultSettings(oVal)
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPCDPaletteLine1)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
                 ' A new line adopts the current chart's timeframe and exchange.
                 moSettings.nPeriod = moDP.Periodicity
@@ -334,7 +332,7 @@ Public Class CDrawSineWave
             If mbMouseIn Then MouseUp(nButton, nShift, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) : mbMouseIn = False
             Dim nSelect As enuSelect
             nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
-            If CBool(nButton And enuMouseButtons.enuLeftMouseButton) Then
+            If CBool(nButton And enuMouseButtons.enuLeftButton) Then
                 'Save original values so that delta's are correctly calculated during modification process
                 mfX1Orig = mfX1 : mfX2Orig = mfX2 : mfY1Orig = mfY1 : mfY2Orig = mfY2
                 mfFreqOrig = moSettings.fFrequency
@@ -479,23 +477,23 @@ Public Class CDrawSineWave
         
         Try
             Select Case nPropId
-                Case enuGraphPropertiesSineWave.LineStyleProperty : moSettings.lLineStyle = CInt(Value)
-                Case enuGraphPropertiesSineWave.LineWidthProperty : moSettings.lLineWidth = CInt(Value)
-                Case enuGraphPropertiesSineWave.ColorProperty : moSettings.lColor = CInt(Value)
+                Case enuTrendlineProp.enuLinePropStyle : moSettings.lLineStyle = CInt(Value)
+                Case enuTrendlineProp.enuLinePropWidth : moSettings.lLineWidth = CInt(Value)
+                Case enuTrendlineProp.enuLinePropColor : moSettings.lColor = CInt(Value)
                 ' X arrives as a date and is converted to TBO. It is ignored without a data
                 ' source.
-                Case enuGraphPropertiesSineWave.X1Property : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case enuGraphPropertiesSineWave.X2Property : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case enuGraphPropertiesSineWave.Y1Property : mfY1 = CSng(Value)
-                Case enuGraphPropertiesSineWave.Y2Property : mfY2 = CSng(Value)
-                Case enuGraphPropertiesSineWave.TagProperty : moSettings.lTag = CInt(Value)
-                Case enuGraphProperties.TypeProperty : moSettings.GraphType = CType(Value, enuGraphType)
-                Case enuGraphProperties.ChartZoneProperty : moSettings.nChartZone = CType(Value, enuPCDChartZone)
-                Case enuGraphProperties.PeriodProperty : moSettings.nPeriod = CType(Value, enuPeriodicity)
-                Case enuGraphProperties.CompressionProperty : moSettings.nCompression = CShort(Value)
-                Case enuGraphProperties.ExchangeProperty : moSettings.sTPExchange = CType(Value, String)
+                Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
+                Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
+                Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = CSng(Value)
+                Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = CSng(Value)
+                Case enuTrendlineProp.enuLinePropTag : moSettings.lTag = CInt(Value)
+                Case enuGraphProp.enuGraphType : moSettings.GraphType = CType(Value, enuGraphType)
+                Case enuGraphProp.enuGraphPropChartZone : moSettings.nChartZone = CType(Value, enuPCDChartZone)
+                Case enuGraphProp.enuGraphPropDataPeriod : moSettings.nPeriod = CType(Value, enuPeriodicity)
+                Case enuGraphProp.enuGraphPropDataCompression : moSettings.nCompression = CShort(Value)
+                Case enuGraphProp.enuGraphTPExchange : moSettings.sTPExchange = CType(Value, String)
                 ' Only this property notifies GraphChange.
-                Case enuGraphProperties.ShowAcrossTimeframesProperty : moSettings.bShowAcrossTimeframes = CType(Value, Boolean) : bUpdateCrtl = True
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : moSettings.bShowAcrossTimeframes = CType(Value, Boolean) : bUpdateCrtl = True
                 Case Else
             End Select
             If bUpdateCrtl And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
@@ -546,7 +544,7 @@ Public Class CDrawSineWave
             Dim sStack As String = String.Empty
             
             Try
-                Type = enuGraphType.enuGraphSineWave
+                Type = enuGraphType.enuGraphTypeSineWave
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
             End Try
@@ -604,8 +602,8 @@ Public Class CDrawSineWave
         lStyle = moPCD.LineStyle
         nCurrWidth = moPCD.LineWidth
         'Set draw mode
-        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeXorPen, enuPCDDrawMode.enuPCDDrawModeCopyPen)
-        moPCD.LineStyle = enuLineStyle.enuLineDotted
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleDot
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         'Draw selection squares

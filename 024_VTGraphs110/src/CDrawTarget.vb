@@ -98,7 +98,7 @@ Imports ZenveLor.enuGraphType
             nOldDrawMode = moPCD.DrawMode
             nOldLineStyle = moSettings.lLineStyle
 
-            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawModeXorPen, enuPCDDrawMode.enuDrawModeCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nOldLineStyle
@@ -125,17 +125,24 @@ Imports ZenveLor.enuGraphType
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The points that place the graph, as X (TBO) and Y (price) pairs.
+    ''' </summary>
+    Private Function GraphPoints() As Single()
+        Return New Single() {mfX1, mfY1}
+    End Function
+
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
         Dim cSource As String = String.Empty
         Try
             Select Case nPropId
-                Case enuProperyType.enuLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     GetProperties = moSettings.lLineStyle
-                Case enuProperyType.enuLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     GetProperties = moSettings.lLineWidth
-                Case enuProperyType.enuColor
+                Case enuTrendlineProp.enuLinePropColor
                     GetProperties = moSettings.lColor
-                Case enuProperyType.enuDateX1
+                Case enuTrendlineProp.enuLinePropDate1
                     If Not moDP Is Nothing Then
                         ' Without a data provider there is no bar to convert, so the current time
                         ' is returned.
@@ -143,31 +150,31 @@ Imports ZenveLor.enuGraphType
                     Else
                         GetProperties = Now
                     End If
-                Case enuProperyType.enuDateX2
+                Case enuTrendlineProp.enuLinePropDate2
                     ' The marker has only one point, so second-point properties read as 0 and are
                     ' ignored when set.
                     GetProperties = 0
-                Case enuProperyType.enuPrice
+                Case enuTrendlineProp.enuLinePropPrice1
                     GetProperties = mfY1
-                Case enuProperyType.enuPrice2
+                Case enuTrendlineProp.enuLinePropPrice2
                     GetProperties = 0
-                Case enuProperyType.enuTag
+                Case enuTrendlineProp.enuLinePropTag
                     GetProperties = moSettings.lTag
-                Case enuProperyType.enuGraphType
+                Case enuGraphProp.enuGraphType
                     GetProperties = moSettings.GraphType
-                Case enuProperyType.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = moSettings.nChartZone
-                Case enuProperyType.enuPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     GetProperties = moSettings.nPeriod
-                Case enuProperyType.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     GetProperties = moSettings.nCompression
-                Case enuProperyType.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     GetProperties = moSettings.sTPExchange
-                Case enuProperyType.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     GetProperties = moSettings.bShowAcrossTimeframes
-                Case enuProperyType.enuGraphPoints
+                Case enuGraphProp.enuGraphPoints
                     GetProperties = GraphPoints()
-                Case enuProperyType.enuKeepInBg
+                Case enuTrendlineProp.enuLinePropAlert
                     GetProperties = False
                 Case Else
                     GetProperties = 0
@@ -234,7 +241,7 @@ Imports ZenveLor.enuGraphType
                 Else
                     ' Red is used when the picture has no stored default settings for this graph
                     ' type.
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPaletteRed)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
                 End If
                 ' A new marker remembers the timeframe and exchange it was drawn on. GetSettings
                 ' and the date conversions rely on these values.
@@ -292,7 +299,7 @@ Imports ZenveLor.enuGraphType
             Dim nSelect As enuSelect
             nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
 
-            If nButton And enuMouseButtons.enuButtonLeft Then
+            If nButton And enuMouseButtons.enuLeftButton Then
                 ' The current position is kept so MouseUp can tell whether this press moved the
                 ' marker.
                 mfX1Orig = mfX1
@@ -412,34 +419,34 @@ Imports ZenveLor.enuGraphType
         Try
 
             Select Case nPropId
-                Case enuProperyType.enuLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     moSettings.lLineStyle = Value
-                Case enuProperyType.enuLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     moSettings.lLineWidth = Value
-                Case enuProperyType.enuColor
+                Case enuTrendlineProp.enuLinePropColor
                     moSettings.lColor = Value
-                Case enuProperyType.enuDateX1
+                Case enuTrendlineProp.enuLinePropDate1
                     ' Without a data provider the date cannot be converted and is ignored.
                     If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-                Case enuProperyType.enuDateX2
-                Case enuProperyType.enuPrice
+                Case enuTrendlineProp.enuLinePropDate2
+                Case enuTrendlineProp.enuLinePropPrice1
                     mfY1 = Value
-                Case enuProperyType.enuPrice2
-                Case enuProperyType.enuTag
+                Case enuTrendlineProp.enuLinePropPrice2
+                Case enuTrendlineProp.enuLinePropTag
                     moSettings.lTag = Value
-                Case enuProperyType.enuGraphType
+                Case enuGraphProp.enuGraphType
                     moSettings.GraphType = Value
-                Case enuProperyType.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     moSettings.nChartZone = Value
-                Case enuProperyType.enuPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     moSettings.nPeriod = Value
-                Case enuProperyType.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     moSettings.nCompression = Value
-                Case enuProperyType.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     moSettings.sTPExchange = Value
-                Case enuProperyType.enuRealLine
+                Case enuGraphProp.enuGraphActive
                     mbRealLine = Value
-                Case enuProperyType.enuShowAcrossTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = Value
                     ' Only this property reports a change to the picture. The other setters update
                     ' the values silently.
@@ -483,7 +490,7 @@ Imports ZenveLor.enuGraphType
         Get
             Dim cSource As String = String.Empty
             Try
-                Return enuGraphType.enuGraphTypeTargetLine
+                Return enuGraphType.enuGraphTypeTarget
             Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
             End Try
@@ -536,7 +543,7 @@ Imports ZenveLor.enuGraphType
         nOldLineStyle = moPCD.LineStyle
         lOldLineWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawModeXorPen, enuPCDDrawMode.enuDrawModeCopyPen)
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
         moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor

@@ -74,7 +74,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 			nLineStyle = CType(moSettings.lLineStyle, enuLineStyle)
 			' While dragging, the XOR pen lets a second identical draw erase the first; MouseUp
 			' relies on this.
-			moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdDrawXorPen, enuPCDDrawMode.pcdDrawCopyPen), enuPCDDrawMode)
+			moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
 			moPCD.DrawScale = mlScale
 			moPCD.ForeColor = moSettings.lColor
 			moPCD.LineStyle = nLineStyle
@@ -114,23 +114,23 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 		Try
 
 			Select Case CInt(nPropId)
-				Case enuTrendLineProperty.enuTLPLineStyle : Return moSettings.lLineStyle
-				Case enuTrendLineProperty.enuTLPLineWidth : Return moSettings.lLineWidth
-				Case enuTrendLineProperty.enuTLPColor : Return moSettings.lColor
+				Case enuTrendlineProp.enuLinePropStyle : Return moSettings.lLineStyle
+				Case enuTrendlineProp.enuLinePropWidth : Return moSettings.lLineWidth
+				Case enuTrendlineProp.enuLinePropColor : Return moSettings.lColor
 				' Without data there is no TBO-to-date mapping, so the current time is returned
 				' instead.
-				Case enuTrendLineProperty.enuTLPX1 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now
-				Case enuTrendLineProperty.enuTLPX2 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now
-				Case enuTrendLineProperty.enuTLPY1 : Return mfY1
-				Case enuTrendLineProperty.enuTLPY2 : Return mfY2
-				Case enuTrendLineProperty.enuTLPTag : Return moSettings.lTag
-				Case enuPropertyId.enuCommonPropGraphType : Return moSettings.GraphType
-				Case enuPropertyId.enuCommonPropChartZone : Return moSettings.nChartZone
-				Case enuPropertyId.enuCommonPropPeriodicity : Return moSettings.nPeriod
-				Case enuPropertyId.enuCommonPropCompression : Return moSettings.nCompression
-				Case enuPropertyId.enuCommonPropTradePeriodExchange : Return moSettings.sTPExchange
-				Case enuPropertyId.enuCommonPropShowAcrossTimeframes : Return moSettings.bShowAcrossTimeframes
-				Case enuTrendLineProperty.enuTLPShowInLegend : Return False
+				Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now
+				Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then Return ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression) Else Return Now
+				Case enuTrendlineProp.enuLinePropPrice1 : Return mfY1
+				Case enuTrendlineProp.enuLinePropPrice2 : Return mfY2
+				Case enuTrendlineProp.enuLinePropTag : Return moSettings.lTag
+				Case enuGraphProp.enuGraphType : Return moSettings.GraphType
+				Case enuGraphProp.enuGraphPropChartZone : Return moSettings.nChartZone
+				Case enuGraphProp.enuGraphPropDataPeriod : Return moSettings.nPeriod
+				Case enuGraphProp.enuGraphPropDataCompression : Return moSettings.nCompression
+				Case enuGraphProp.enuGraphTPExchange : Return moSettings.sTPExchange
+				Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : Return moSettings.bShowAcrossTimeframes
+				Case enuTrendlineProp.enuLinePropAlert : Return False
 				' Unknown property ids return 0 rather than raising.
 				Case Else : Return 0
 			End Select
@@ -201,7 +201,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 				If moPCD.GetDefaultSettings(moSettings.GraphType, oSett) Then
 					SetDefaultSettings(CType(oSett, Byte()))
 				Else
-					moSettings.lColor = moPCD.Palette(enuPCDPalette.pcdPaletteGraphBase)
+					moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphLine)
 				End If
 				moSettings.nPeriod = moDP.Periodicity
 				moSettings.nCompression = moDP.Compression
@@ -508,22 +508,22 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 		Try
 
 			Select Case CInt(nPropId)
-				Case enuTrendLineProperty.enuTLPLineStyle : moSettings.lLineStyle = CInt(Value)
-				Case enuTrendLineProperty.enuTLPLineWidth : moSettings.lLineWidth = CInt(Value)
-				Case enuTrendLineProperty.enuTLPColor : moSettings.lColor = CInt(Value)
-				Case enuTrendLineProperty.enuTLPX1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
-				Case enuTrendLineProperty.enuTLPX2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
-				Case enuTrendLineProperty.enuTLPY1 : mfY1 = CSng(Value)
-				Case enuTrendLineProperty.enuTLPY2 : mfY2 = CSng(Value)
-				Case enuTrendLineProperty.enuTLPTag : moSettings.lTag = CInt(Value)
-				Case enuPropertyId.enuCommonPropGraphType : moSettings.GraphType = CType(CInt(Value), enuGraphType)
-				Case enuPropertyId.enuCommonPropChartZone : moSettings.nChartZone = CType(CInt(Value), enuPCDChartZone)
-				Case enuPropertyId.enuCommonPropPeriodicity : moSettings.nPeriod = CType(CInt(Value), enuPeriodicity)
-				Case enuPropertyId.enuCommonPropCompression : moSettings.nCompression = CShort(Value)
-				Case enuPropertyId.enuCommonPropTradePeriodExchange : moSettings.sTPExchange = CStr(Value)
+				Case enuTrendlineProp.enuLinePropStyle : moSettings.lLineStyle = CInt(Value)
+				Case enuTrendlineProp.enuLinePropWidth : moSettings.lLineWidth = CInt(Value)
+				Case enuTrendlineProp.enuLinePropColor : moSettings.lColor = CInt(Value)
+				Case enuTrendlineProp.enuLinePropDate1 : If Not moDP Is Nothing Then mfX1 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
+				Case enuTrendlineProp.enuLinePropDate2 : If Not moDP Is Nothing Then mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
+				Case enuTrendlineProp.enuLinePropPrice1 : mfY1 = CSng(Value)
+				Case enuTrendlineProp.enuLinePropPrice2 : mfY2 = CSng(Value)
+				Case enuTrendlineProp.enuLinePropTag : moSettings.lTag = CInt(Value)
+				Case enuGraphProp.enuGraphType : moSettings.GraphType = CType(CInt(Value), enuGraphType)
+				Case enuGraphProp.enuGraphPropChartZone : moSettings.nChartZone = CType(CInt(Value), enuPCDChartZone)
+				Case enuGraphProp.enuGraphPropDataPeriod : moSettings.nPeriod = CType(CInt(Value), enuPeriodicity)
+				Case enuGraphProp.enuGraphPropDataCompression : moSettings.nCompression = CShort(Value)
+				Case enuGraphProp.enuGraphTPExchange : moSettings.sTPExchange = CStr(Value)
 				' Only the across-timeframes flag notifies the picture; other property changes
 				' take effect on the next draw.
-				Case enuPropertyId.enuCommonPropShowAcrossTimeframes : moSettings.bShowAcrossTimeframes = CBool(Value) : bNotify = True
+				Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes : moSettings.bShowAcrossTimeframes = CBool(Value) : bNotify = True
 			End Select
 
 			If bNotify And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
@@ -579,7 +579,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 
 			Try
 
-				Return enuGraphType.enuTironeLevels
+				Return enuGraphType.enuGraphTypeTironeLevels
 
 			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sHandlerStack)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHandlerStack, False)
@@ -638,7 +638,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 		Dim nLineWidth As Short = moPCD.LineWidth
 
 		'draw highlights
-		moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdDrawXorPen, enuPCDDrawMode.pcdDrawCopyPen), enuPCDDrawMode)
+		moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
 		moPCD.LineStyle = CType(0, enuLineStyle)
 		moPCD.LineWidth = CShort(1)
 		moPCD.ForeColor = moSettings.lColor
@@ -646,7 +646,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 		moPCD.DrawScale = 0
 		moPCD.Line(22, fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, HighLightColor(moPCD.BackColor))
 		' The second handle is not drawn for the enuAndrewPF graph type.
-		If moSettings.GraphType <> enuGraphType.enuAndrewPF Then moPCD.Line(22, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
+		If moSettings.GraphType <> enuGraphType.enuGraphTypePitchfork Then moPCD.Line(22, fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, HighLightColor(moPCD.BackColor))
 
 		' Line style, width and draw mode are restored afterwards, but ForeColor stays as set
 		' above.

@@ -103,45 +103,45 @@ Public Class CDrawTrendline
         Try
             'Note: called to retrieve properties
             Select Case nPropId
-                Case enuSettingID.enuLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     GetProperties = moSettings.lLineStyle
-                Case enuSettingID.enuLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     GetProperties = moSettings.lLineWidth
-                Case enuSettingID.enuColor
+                Case enuTrendlineProp.enuLinePropColor
                     GetProperties = moSettings.lColor
-                Case enuSettingID.enuDate1
+                Case enuTrendlineProp.enuLinePropDate1
                     If moDP IsNot Nothing Then
                         GetProperties = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
-                Case enuSettingID.enuDate2
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP IsNot Nothing Then
                         GetProperties = ConvertTBOToDate(mfX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
-                Case enuSettingID.enuNumeric3
+                Case enuTrendlineProp.enuLinePropPrice1
                     GetProperties = mfY1
-                Case enuSettingID.enuNumeric4
+                Case enuTrendlineProp.enuLinePropPrice2
                     GetProperties = mfY2
-                Case enuSettingID.enuTag
+                Case enuTrendlineProp.enuLinePropTag
                     GetProperties = moSettings.lTag
-                Case enuSettingID.enuAlert
+                Case enuTrendlineProp.enuLinePropAlert
                     GetProperties = moSettings.bAlert
-                Case enuSettingID.enuEnable
+                Case enuTrendlineProp.enuLinePropAlertEnabled
                     GetProperties = moSettings.bEnabled
-                Case enuSettingID.enuGraphType
+                Case CShort(enuGraphProp.enuGraphType)
                     GetProperties = moSettings.GraphType
-                Case enuSettingID.enuChartZone
+                Case CShort(enuGraphProp.enuGraphPropChartZone)
                     GetProperties = moSettings.nChartZone
-                Case enuSettingID.enuPeriod
+                Case CShort(enuGraphProp.enuGraphPropDataPeriod)
                     GetProperties = moSettings.nPeriod
-                Case enuSettingID.enuCompression
+                Case CShort(enuGraphProp.enuGraphPropDataCompression)
                     GetProperties = moSettings.nCompression
-                Case enuSettingID.enuTPExchange
+                Case CShort(enuGraphProp.enuGraphTPExchange)
                     GetProperties = moSettings.sTPExchange
-                Case enuSettingID.enuAcrossTimeframes
+                Case CShort(enuGraphProp.enuGraphPropShowAcrossAllTimeframes)
                     GetProperties = moSettings.bShowAcrossTimeframes
                 Case Else
                     GetProperties = 0
@@ -162,47 +162,47 @@ Public Class CDrawTrendline
 
             'Note: called to set properties
             Select Case nPropID
-                Case enuSettingID.enuLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     moSettings.lLineStyle = CInt(Value)
-                Case enuSettingID.enuLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     moSettings.lLineWidth = CInt(Value)
-                Case enuSettingID.enuColor
+                Case enuTrendlineProp.enuLinePropColor
                     moSettings.lColor = CInt(Value)
                 ' Without a data provider a date cannot be turned into a TBO position, so the
                 ' value is dropped.
-                Case enuSettingID.enuDate1
+                Case enuTrendlineProp.enuLinePropDate1
                     If moDP IsNot Nothing Then
                         mfX1 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
                     End If
-                Case enuSettingID.enuDate2
+                Case enuTrendlineProp.enuLinePropDate2
                     If moDP IsNot Nothing Then
                         mfX2 = ConvertDateToTBO(CDate(Value), moDP, moSettings.bShowAcrossTimeframes, CInt(moSettings.nPeriod), moSettings.nCompression)
                     End If
-                Case enuSettingID.enuNumeric3
+                Case enuTrendlineProp.enuLinePropPrice1
                     mfY1 = CSng(Value)
-                Case enuSettingID.enuNumeric4
+                Case enuTrendlineProp.enuLinePropPrice2
                     mfY2 = CSng(Value)
-                Case enuSettingID.enuTag
+                Case enuTrendlineProp.enuLinePropTag
                     moSettings.lTag = CInt(Value)
-                Case enuSettingID.enuAlert
+                Case enuTrendlineProp.enuLinePropAlert
                     moSettings.bAlert = CBool(Value)
                     ' Only the alert and across-timeframes settings notify the picture. Other
                     ' changes wait for the caller to redraw.
                     bUpdateGraph = True
-                Case enuSettingID.enuAcrossTimeframes
+                Case CShort(enuGraphProp.enuGraphPropShowAcrossAllTimeframes)
                     moSettings.bShowAcrossTimeframes = CBool(Value)
                     bUpdateGraph = True
-                Case enuSettingID.enuEnable
+                Case enuTrendlineProp.enuLinePropAlertEnabled
                     moSettings.bEnabled = CBool(Value)
-                Case enuSettingID.enuGraphType
+                Case CShort(enuGraphProp.enuGraphType)
                     moSettings.GraphType = CType(CInt(Value), enuGraphType)
-                Case enuSettingID.enuChartZone
+                Case CShort(enuGraphProp.enuGraphPropChartZone)
                     moSettings.nChartZone = CByte(Value)
-                Case enuSettingID.enuPeriod
+                Case CShort(enuGraphProp.enuGraphPropDataPeriod)
                     moSettings.nPeriod = CType(CInt(Value), enuPeriodicity)
-                Case enuSettingID.enuCompression
+                Case CShort(enuGraphProp.enuGraphPropDataCompression)
                     moSettings.nCompression = CShort(Value)
-                Case enuSettingID.enuTPExchange
+                Case CShort(enuGraphProp.enuGraphTPExchange)
                     moSettings.sTPExchange = CStr(Value)
             End Select
 
@@ -415,7 +415,7 @@ Public Class CDrawTrendline
                 Else
                     ' No stored defaults exist, so only the colour is set, taken from the chart
                     ' palette.
-                    moSettings.lColor = CInt(moPCD.Palette(enuPCDPalette.pcdPaletteChart))
+                    moSettings.lColor = CInt(moPCD.Palette(enuPCDPalette.enuPalGraphLine))
                 End If
 
                 moSettings.nPeriod = moDP.Periodicity
@@ -493,7 +493,7 @@ Public Class CDrawTrendline
 
             ' XOR pen while dragging, so drawing the same line twice restores the pixels
             ' underneath. MouseUp relies on this to erase the drag image.
-            moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdXorPen, enuPCDDrawMode.pcdCopyPen), enuPCDDrawMode)
+            moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = nLineStyle
@@ -557,7 +557,7 @@ Public Class CDrawTrendline
 
             ' Only the left button starts a drag or places the line; other buttons just report the
             ' hit.
-            If (nButton And enuMouseButtons.LeftButton) <> 0 Then
+            If (nButton And enuMouseButtons.enuLeftButton) <> 0 Then
                 mfX1Orig = mfX1
                 mfX2Orig = mfX2
 
@@ -580,7 +580,7 @@ Public Class CDrawTrendline
                     mfY1 = mfY
                     mfY2 = mfY
 
-                    If moSettings.GraphType = enuGraphType.enuGraphHorizontalLine Then
+                    If moSettings.GraphType = enuGraphType.enuGraphTypeSupport Then
                         ' A horizontal line runs from the click to the right edge of the area.
                         mfX2 = moPCD.XDevToUser(fOri_X + fWidth, mlScale)
                     End If
@@ -622,7 +622,7 @@ Public Class CDrawTrendline
 
                     ' A horizontal line keeps both prices equal and its right end pinned to the
                     ' area's right edge, whichever point is dragged.
-                    If moSettings.GraphType = enuGraphType.enuGraphHorizontalLine Then
+                    If moSettings.GraphType = enuGraphType.enuGraphTypeSupport Then
                         mfY2 = mfY1
                         mfX2 = moPCD.XDevToUser(fOri_X + fWidth, mlScale)
                     End If
@@ -631,7 +631,7 @@ Public Class CDrawTrendline
                     mfX2 = fUserX
                     mfY2 = fUserY
 
-                    If moSettings.GraphType = enuGraphType.enuGraphHorizontalLine Then
+                    If moSettings.GraphType = enuGraphType.enuGraphTypeSupport Then
                         mfY1 = mfY2
                         mfX2 = moPCD.XDevToUser(fOri_X + fWidth, mlScale)
                     End If
@@ -777,7 +777,7 @@ Public Class CDrawTrendline
                 If bP1InRect Or bP2InRect Then
                     IsOutdated = False
                     Exit Function
-                ElseIf moSettings.GraphType = enuGraphType.enuGraphTrendLine Then
+                ElseIf moSettings.GraphType = enuGraphType.enuGraphTypeSegment Then
                     If Not (bP1InRect Or bP2InRect) Then
                         ' A trend line with both ends outside is kept only when it belongs to
                         ' another timeframe.
@@ -872,16 +872,16 @@ Public Class CDrawTrendline
         nLineStyle = moPCD.LineStyle
         nLineWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.pcdXorPen, enuPCDDrawMode.pcdCopyPen), enuPCDDrawMode)
-        moPCD.LineStyle = enuLineStyle.pcdSolid
+        moPCD.DrawMode = CType(IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen), enuPCDDrawMode)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0
 
-        moPCD.Line(CShort(enuPColorIndex.pcdSysColorHighLight), fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, modGraphUtils.HighLightColor(moPCD.BackColor))
+        moPCD.Line(CShort(enuLineFlags.B), fX1 - 3, fY1 - 3, fX1 + 3, fY1 + 3, modGraphUtils.HighLightColor(moPCD.BackColor))
 
-        If moSettings.GraphType <> enuGraphType.enuGraphHorizontalLine Then _
-            moPCD.Line(CShort(enuPColorIndex.pcdSysColorHighLight), fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, modGraphUtils.HighLightColor(moPCD.BackColor))
+        If moSettings.GraphType <> enuGraphType.enuGraphTypeSupport Then _
+            moPCD.Line(CShort(enuLineFlags.B), fX2 - 3, fY2 - 3, fX2 + 3, fY2 + 3, modGraphUtils.HighLightColor(moPCD.BackColor))
 
         ' ForeColor and DrawScale are left as set here.
         moPCD.LineStyle = nLineStyle
@@ -918,7 +918,7 @@ Public Class CDrawTrendline
             fY2 = moPCD.YUserToDev(mfY2, mlScale)
 
             Select Case moSettings.GraphType
-                Case enuGraphType.enuGraphTrendLine
+                Case enuGraphType.enuGraphTypeSegment
                     fMinX = Math.Min(fX1, fX2) - 3
                     fMinY = Math.Min(fY1, fY2) - 3
 
@@ -927,7 +927,7 @@ Public Class CDrawTrendline
 
                 ' The box runs from the line's left end and upper edge, less 3 pixels, to the
                 ' area's right and bottom edges.
-                Case enuGraphType.enuGraphHorizontalLine
+                Case enuGraphType.enuGraphTypeSupport
                     fMinX = Math.Min(fX1, fX2) - 3
                     fMinY = Math.Min(fY1, fY2) - 3
 
@@ -936,7 +936,7 @@ Public Class CDrawTrendline
 
                 ' The box runs from point 1, with 3 pixels of slack, to the area edge on the side
                 ' where point 2 lies.
-                Case enuGraphType.enuGraphRay
+                Case enuGraphType.enuGraphTypeRay
                     fMinX = CSng(IIf(fX2 > fX1, fX1 - 3, fOri_X))
                     fMaxX = CSng(IIf(fX2 > fX1, fOri_X + fWidth, fX1 + 3))
 
@@ -944,7 +944,7 @@ Public Class CDrawTrendline
                     fMaxY = CSng(IIf(fY2 > fY1, fOri_Y + fHeight, fY1 + 3))
 
                 ' An extended line spans the whole area, so the box is the area itself.
-                Case enuGraphType.enuGraphExtendedLine
+                Case enuGraphType.enuGraphTypeLine
                     fMinX = fOri_X
                     fMinY = fOri_Y
 

@@ -83,7 +83,7 @@ Imports VelnoMex
 
             ' While dragging, the XOR pen lets the next identical call erase this image. Otherwise
             ' the line is painted normally.
-            moPCD.DrawMode = IIf(mbMouseIn, enuOTDrawModeXorPen, enuOTDrawModeCopyPen)
+            moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
             moPCD.DrawScale = mlScale
             moPCD.ForeColor = moSettings.lColor
             moPCD.LineStyle = CType(nLineStyle, ZenveLor.enuLineStyle)
@@ -105,59 +105,59 @@ Imports VelnoMex
 
         Try
             Select Case nPropId
-                Case enuPId.enuPIdLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     GetProperties = moSettings.lLineStyle
 
-                Case enuPId.enuPIdLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     GetProperties = moSettings.lLineWidth
 
-                Case enuPId.enuPIdColor
+                Case enuTrendlineProp.enuLinePropColor
                     GetProperties = moSettings.lColor
 
                 ' Start and end both give the single anchor. Without a data provider the current
                 ' time is returned.
-                Case enuPId.enuPIdStartDate
+                Case enuTrendlineProp.enuLinePropDate1
                     If Not moDP Is Nothing Then
                         GetProperties = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
 
-                Case enuPId.enuPIdEndDate
+                Case enuTrendlineProp.enuLinePropDate2
                     If Not moDP Is Nothing Then
                         GetProperties = ConvertTBOToDate(mfX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     Else
                         GetProperties = Now
                     End If
 
-                Case enuPId.enuPIdStartValue
+                Case enuTrendlineProp.enuLinePropPrice1
                     GetProperties = mfY1
 
-                Case enuPId.enuPIdEndValue
+                Case enuTrendlineProp.enuLinePropPrice2
                     GetProperties = mfY1
 
-                Case enuPId.enuPIdTag
+                Case enuTrendlineProp.enuLinePropTag
                     GetProperties = moSettings.lTag
 
-                Case enuPId.enuPIdGraphType
+                Case enuGraphProp.enuGraphType
                     GetProperties = moSettings.GraphType
 
-                Case enuPId.enuPIdChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = moSettings.nChartZone
 
-                Case enuPId.enuPIdPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     GetProperties = moSettings.nPeriod
 
-                Case enuPId.enuPIdCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     GetProperties = moSettings.nCompression
 
-                Case enuPId.enuPIdTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     GetProperties = moSettings.sTPExchange
 
-                Case enuPId.enuPIdShowAcrossTimeFrames
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     GetProperties = moSettings.bShowAcrossTimeframes
 
-                Case enuPId.enuPIdIsPriceMagnetic
+                Case enuTrendlineProp.enuLinePropAlert
                     GetProperties = False
 
                 ' Unknown ids give 0 rather than raising.
@@ -231,7 +231,7 @@ Imports VelnoMex
                 If moPCD.GetDefaultSettings(moSettings.GraphType, oValue) Then
                     SetDefaultSettings(CType(oValue, Byte()))
                 Else
-                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPCDAxisColor)
+                    moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalScale)
                 End If
                 moSettings.nPeriod = moDP.Periodicity
                 moSettings.nCompression = moDP.Compression
@@ -302,7 +302,7 @@ Imports VelnoMex
 
             nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight)
 
-            If (nButton And ZenveLor.enuMouseButtons.enuMouseLeft) <> 0 Then
+            If (nButton And ZenveLor.enuMouseButtons.enuLeftButton) <> 0 Then
                 mfX1Orig = mfX1
                 mfY1Orig = mfY1
                 mnSelect = nSelect
@@ -449,52 +449,52 @@ Imports VelnoMex
 
         Try
             Select Case nPropId
-                Case enuPId.enuPIdLineStyle
+                Case enuTrendlineProp.enuLinePropStyle
                     moSettings.lLineStyle = Value
 
-                Case enuPId.enuPIdLineWidth
+                Case enuTrendlineProp.enuLinePropWidth
                     moSettings.lLineWidth = Value
 
-                Case enuPId.enuPIdColor
+                Case enuTrendlineProp.enuLinePropColor
                     moSettings.lColor = Value
 
-                Case enuPId.enuPIdStartDate
+                Case enuTrendlineProp.enuLinePropDate1
                     If Not moDP Is Nothing Then
                         mfX1 = ConvertDateToTBO(Value, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     End If
 
                 ' End date and end value are accepted and ignored. The line has one anchor, set
                 ' through the start fields.
-                Case enuPId.enuPIdEndDate
+                Case enuTrendlineProp.enuLinePropDate2
                     If Not moDP Is Nothing Then
                     End If
 
-                Case enuPId.enuPIdStartValue
+                Case enuTrendlineProp.enuLinePropPrice1
                     mfY1 = Value
 
-                Case enuPId.enuPIdEndValue
+                Case enuTrendlineProp.enuLinePropPrice2
 
-                Case enuPId.enuPIdTag
+                Case enuTrendlineProp.enuLinePropTag
                     moSettings.lTag = Value
 
-                Case enuPId.enuPIdGraphType
+                Case enuGraphProp.enuGraphType
                     moSettings.GraphType = Value
 
-                Case enuPId.enuPIdChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     moSettings.nChartZone = Value
 
-                Case enuPId.enuPIdPeriod
+                Case enuGraphProp.enuGraphPropDataPeriod
                     moSettings.nPeriod = Value
 
-                Case enuPId.enuPIdCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     moSettings.nCompression = Value
 
-                Case enuPId.enuPIdTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     moSettings.sTPExchange = Value
 
                 ' Only this property triggers GraphChange; the other changes are not reported
                 ' here.
-                Case enuPId.enuPIdShowAcrossTimeFrames
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     moSettings.bShowAcrossTimeframes = Value
                     bRedraw = True
             End Select
@@ -541,7 +541,7 @@ Imports VelnoMex
             Dim sCallStack As String = String.Empty
 
             Try
-                Type = enuGraphType.enuGTVerticalLine
+                Type = enuGraphType.enuGraphTypeVLine
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
@@ -595,8 +595,8 @@ Imports VelnoMex
         nOldLineStyle = moPCD.LineStyle
         nOldWidth = moPCD.LineWidth
 
-        moPCD.DrawMode = IIf(mbMouseIn, enuOTDrawModeXorPen, enuOTDrawModeCopyPen)
-        moPCD.LineStyle = enuLineStyle.enuLSSolid
+        moPCD.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawXorPen, enuPCDDrawMode.enuDrawCopyPen)
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
 

@@ -55,7 +55,7 @@ Public Class CDrawsettingsFibonacciArc
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grFibonacciArc)
+        Return (mnGraphType = enuGraphType.enuGraphTypeFibonacciArc)
     End Function
 
 

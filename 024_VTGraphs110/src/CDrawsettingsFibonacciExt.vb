@@ -86,7 +86,7 @@ Public Class CDrawSettingsFibonacciExt
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grFibonacciExt)
+        Return (mnGraphType = enuGraphType.enuGraphTypeFibonacciExt)
     End Function
 
 

@@ -35,7 +35,7 @@ Friend Class CDrawSettingsFulcrum
     '==================================================================
 
     Sub New()
-        mnGraphType = enuGraphType.grFulcrum
+        mnGraphType = enuGraphType.enuGraphTypeFulcrum
         lTag = -1
         mnVersion = VERSION_1
         'default values
@@ -43,11 +43,11 @@ Friend Class CDrawSettingsFulcrum
         ' All three lines default to width 2 and Goldenrod. Only the fulcrum line itself is solid.
         nFulcrumCushionWidth = 2
         nFulcrumWidth = 2
-        nTradingCushionStyle = enuLineStyle.lskDotted
+        nTradingCushionStyle = enuLineStyle.enuLineStyleDot
         nTradingCushionColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
-        nFulcrumCushionStyle = enuLineStyle.lskDotted
+        nFulcrumCushionStyle = enuLineStyle.enuLineStyleDot
         nFulcrumCushionColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
-        nFulcrumStyle = enuLineStyle.lskSolid
+        nFulcrumStyle = enuLineStyle.enuLineStyleSolid
         nFulcrumColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
         sTPExchange = ""
     End Sub
@@ -90,7 +90,7 @@ Friend Class CDrawSettingsFulcrum
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grFulcrum)
+        Return (mnGraphType = enuGraphType.enuGraphTypeFulcrum)
     End Function
 
 

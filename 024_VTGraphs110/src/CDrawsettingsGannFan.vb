@@ -56,7 +56,7 @@ Public Class CDrawSettingsGannFan
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grGannFan)
+        Return (mnGraphType = enuGraphType.enuGraphTypeGannFan)
     End Function
 
 

@@ -31,12 +31,12 @@ Friend Class CDrawSettingsOutsideRange
 
 
     Public Sub New()
-        mnGraphType = enuGraphType.grOutsideRange
+        mnGraphType = enuGraphType.enuGraphTypeOutsideRange
         lTag = -1
         mnVersion = VERSION_1
         ' New drawings start as solid lines of width 1 that show on all timeframes.
         nWidth = 1
-        nStyle = enuLineStyle.lskSolid
+        nStyle = enuLineStyle.enuLineStyleSolid
         ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
         sTPExchange = ""
         bShowAcrossTimeframes = True
@@ -101,7 +101,7 @@ Friend Class CDrawSettingsOutsideRange
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.grOutsideRange)
+        Return (mnGraphType = enuGraphType.enuGraphTypeOutsideRange)
     End Function
 
 

@@ -8,8 +8,6 @@ Imports ZenveLor.modOTError
 ''' @COMClass(Yes)
 ''' </summary>
 <ComClass("89F15C0B-B75D-4313-9135-32346C92B479", "FE8B4354-C2DB-4BC8-8EB0-370D04363066")>
-<System.Runtime.InteropServices.Guid("89F15C0B-B75D-4313-9135-32346C92B479")>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 Public Class COTGraphsLib
 
     ''' <summary>

@@ -83,7 +83,7 @@ Imports ZenveLor
 
         Try
             For Each oGraph In mcolGraphs
-                If oGraph.MouseDown(enuMouseButtons.ButtonLeft, enuKeyMasks.KeyNone, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) Then
+                If oGraph.MouseDown(enuMouseButtons.enuLeftButton, 0, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) Then
                     MouseHandled = True
                     Exit Function
                 End If
@@ -360,13 +360,13 @@ Imports ZenveLor
             If bGraphsOnly Then Exit Sub
 
             'Release Plot area
-            If mnPlotArea <> ZenveLor.enuPCDChartZone.ZonePrice And mnPlotArea <> ZenveLor.enuPCDChartZone.ZoneNone And Not moGraphManager Is Nothing Then
+            If mnPlotArea <> ZenveLor.enuPCDChartZone.enuChartZonePricePlot And mnPlotArea <> ZenveLor.enuPCDChartZone.enuChartZoneNone And Not moGraphManager Is Nothing Then
                 'When implementation of code for plotting on only part of the zone is addressed, this
                 '     will require adjustment
                 moGraphManager.OTPicture.ReleasePlotArea((mnPlotArea))
                 ' Marked ZoneNone so a second Terminate does not release the zone again, and the
                 ' next Full call requests a new one.
-                mnPlotArea = ZenveLor.enuPCDChartZone.ZoneNone
+                mnPlotArea = ZenveLor.enuPCDChartZone.enuChartZoneNone
             End If
 
             'Terminate the child, if any
@@ -393,7 +393,7 @@ Imports ZenveLor
         Dim sMsg As String = String.Empty
 
         Try
-            PlotPriceLineEx(nX1, fY1, ZenveLor.enuBarPos.VTBarCenter, nX2, fY2, ZenveLor.enuBarPos.VTBarCenter, lLineColor, nLineStyle, nLineWidth)
+            PlotPriceLineEx(nX1, fY1, ZenveLor.enuBarPos.enuBarPosMiddle, nX2, fY2, ZenveLor.enuBarPos.enuBarPosMiddle, lLineColor, nLineStyle, nLineWidth)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -418,7 +418,7 @@ Imports ZenveLor
             ' When the child's symbol differs, the scale arrays and user scale make the line
             ' follow that symbol's range. Otherwise the arrays are Nothing and the main price
             ' scale is used.
-            AddTrendline(lStartRecord, nStartBarPos, fStartValue, lEndRecord, nEndBarPos, fEndValue, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZonePrice)
+            AddTrendline(lStartRecord, nStartBarPos, fStartValue, lEndRecord, nEndBarPos, fEndValue, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -475,8 +475,8 @@ Imports ZenveLor
             oSystemPlot = New CSystemPlotObj()
             oGraph = oSystemPlot
 
-            oSystemPlot.InitializeVerticalMarker(msPlottee, CInt(afTBO(nRecord)), fHigh, fLow, ZenveLor.enuPCDChartZone.ZonePrice, ZenveLor.enuPlotScale.MainPriceScale, nLineStyle, nLineWidth, lLineColor, afPriceScaleMinValue, afPriceScaleMaxValue)
-            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.ZonePrice)
+            oSystemPlot.InitializeVerticalMarker(msPlottee, CInt(afTBO(nRecord)), fHigh, fLow, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, ZenveLor.enuPlotScale.enuPlotScalePrice, nLineStyle, nLineWidth, lLineColor, afPriceScaleMinValue, afPriceScaleMaxValue)
+            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             mcolGraphs.Add(oGraph)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -531,8 +531,8 @@ Imports ZenveLor
             oSystemPlot = New CSystemPlotObj()
             oGraph = oSystemPlot
 
-            oSystemPlot.InitializeEllipse(msPlottee, fTBO, fY1, fRadius, ZenveLor.enuPCDChartZone.ZonePrice, ZenveLor.enuPlotScale.MainPriceScale, nLineStyle, nLineWidth, nLineColor, afPriceScaleMinValue, afPriceScaleMaxValue)
-            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.ZonePrice)
+            oSystemPlot.InitializeEllipse(msPlottee, fTBO, fY1, fRadius, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, ZenveLor.enuPlotScale.enuPlotScalePrice, nLineStyle, nLineWidth, nLineColor, afPriceScaleMinValue, afPriceScaleMaxValue)
+            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             mcolGraphs.Add(oGraph)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -584,8 +584,8 @@ Imports ZenveLor
             oSystemPlot = New CSystemPlotObj()
             oGraph = oSystemPlot
 
-            oSystemPlot.InitializeArrow(msPlottee, fTBO, fY1, bArrowUp, ZenveLor.enuPCDChartZone.ZonePrice, ZenveLor.enuPlotScale.MainPriceScale, nFillColor, afPriceScaleMinValue, afPriceScaleMaxValue)
-            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.ZonePrice)
+            oSystemPlot.InitializeArrow(msPlottee, fTBO, fY1, bArrowUp, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, ZenveLor.enuPlotScale.enuPlotScalePrice, nFillColor, afPriceScaleMinValue, afPriceScaleMaxValue)
+            moGraphManager.AddGraph(oGraph, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             mcolGraphs.Add(oGraph)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -609,7 +609,7 @@ Imports ZenveLor
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
             ' The rectangle is drawn on the price zone with the same scale choice as
             ' PlotPriceLineEx.
-            AddEngulfRect(lStartRec, lEndRec, fHighValue, fLowValue, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZonePrice)
+            AddEngulfRect(lStartRec, lEndRec, fHighValue, fLowValue, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -631,7 +631,7 @@ Imports ZenveLor
 
             'make sure OTData has Volume
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddTrendline(nX1, ZenveLor.enuBarPos.VTBarCenter, fY1, nX2, ZenveLor.enuBarPos.VTBarCenter, fY2, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZoneVolume)
+            AddTrendline(nX1, ZenveLor.enuBarPos.enuBarPosMiddle, fY1, nX2, ZenveLor.enuBarPos.enuBarPosMiddle, fY2, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -656,9 +656,9 @@ Imports ZenveLor
             ' A single point is drawn from the left to the right edge of its bar. It shows as a
             ' short horizontal mark instead of a zero-length line.
             If nX1 = nX2 AndAlso fY1 = fY2 Then
-                AddTrendline(nX1, ZenveLor.enuBarPos.VTBarLeft, fY1, nX2, ZenveLor.enuBarPos.VTBarRight, fY2, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+                AddTrendline(nX1, ZenveLor.enuBarPos.enuBarPosLeft, fY1, nX2, ZenveLor.enuBarPos.enuBarPosRight, fY2, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
             Else
-                AddTrendline(nX1, ZenveLor.enuBarPos.VTBarCenter, fY1, nX2, ZenveLor.enuBarPos.VTBarCenter, fY2, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+                AddTrendline(nX1, ZenveLor.enuBarPos.enuBarPosMiddle, fY1, nX2, ZenveLor.enuBarPos.enuBarPosMiddle, fY2, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
             End If
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -682,9 +682,9 @@ Imports ZenveLor
 
             ' An unassigned zone defaults to the price zone. Only the price zone uses the main
             ' price scale; any other zone scales against moDP's per-record low and high.
-            nPlotArea = CType(IIf(mnPlotArea = ZenveLor.enuPCDChartZone.ZoneNone, ZenveLor.enuPCDChartZone.ZonePrice, mnPlotArea), ZenveLor.enuPCDChartZone)
-            nScale = CType(IIf(nPlotArea = ZenveLor.enuPCDChartZone.ZonePrice, ZenveLor.enuPlotScale.MainPriceScale, ZenveLor.enuPlotScale.UserScale), ZenveLor.enuPlotScale)
-            If nScale = ZenveLor.enuPlotScale.MainPriceScale Then
+            nPlotArea = CType(IIf(mnPlotArea = ZenveLor.enuPCDChartZone.enuChartZoneNone, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, mnPlotArea), ZenveLor.enuPCDChartZone)
+            nScale = CType(IIf(nPlotArea = ZenveLor.enuPCDChartZone.enuChartZonePricePlot, ZenveLor.enuPlotScale.enuPlotScalePrice, ZenveLor.enuPlotScale.enuPlotScaleCustom), ZenveLor.enuPlotScale)
+            If nScale = ZenveLor.enuPlotScale.enuPlotScalePrice Then
                 GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
                 AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, nPlotArea)
             Else
@@ -710,7 +710,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddMultiPolyLine(afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.ZonePrice)
+            AddMultiPolyLine(afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -732,7 +732,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZoneVolume)
+            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -759,7 +759,7 @@ Imports ZenveLor
 
             SetFullChartZone()
 
-            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -784,7 +784,7 @@ Imports ZenveLor
 
             SetFullChartZone()
 
-            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -801,7 +801,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             SetFullChartZone()
-            AddMultiPolyLine(afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth, afMinScaleValue, afMaxScaleValue, True, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddMultiPolyLine(afX, afY, anBox, anNumPoints, anStyleIndex, nNumLines, alLineColor, anLineStyle, anLineWidth, afMinScaleValue, afMaxScaleValue, True, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -821,7 +821,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddPolyLine(anRecords, afValues, nNumRec, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZonePrice, afMinScaleValue, afMaxScaleValue, False)
+            AddPolyLine(anRecords, afValues, nNumRec, lLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, afMinScaleValue, afMaxScaleValue, False)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -841,7 +841,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddPolyLine(anRecords, afValues, nNumRec, alLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZonePrice, afMinScaleValue, afMaxScaleValue, False)
+            AddPolyLine(anRecords, afValues, nNumRec, alLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, afMinScaleValue, afMaxScaleValue, False)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -861,7 +861,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddPolyLine(anRecords, afValues, nNumRec, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.VolumeScale, ZenveLor.enuPCDChartZone.ZoneVolume, afMinScaleValue, afMaxScaleValue, False)
+            AddPolyLine(anRecords, afValues, nNumRec, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleVolume, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot, afMinScaleValue, afMaxScaleValue, False)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -877,7 +877,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             SetFullChartZone()
-            AddCustomLine(anRecords, afValues, nNumRec, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddCustomLine(anRecords, afValues, nNumRec, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -893,7 +893,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             SetFullChartZone()
-            AddCustomLine(anRecords, afValues, nNumRec, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea, False)
+            AddCustomLine(anRecords, afValues, nNumRec, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea, False)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -944,7 +944,7 @@ Imports ZenveLor
 
             ' nNumLines is also passed as the line width, with line style 0. The final True
             ' switches the plot object to its heatmap type.
-            AddCustomLine(anRecords, afValues, lNumRecords, afMinValues, afMaxValues, True, alLineColor, 0, CShort(nNumLines), ZenveLor.enuPlotScale.UserScale, mnPlotArea, True)
+            AddCustomLine(anRecords, afValues, lNumRecords, afMinValues, afMaxValues, True, alLineColor, 0, CShort(nNumLines), ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea, True)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -964,7 +964,7 @@ Imports ZenveLor
             SetFullChartZone()
             ' The scale text colour always comes from the picture palette. Only the scale colour
             ' is the caller's.
-            lColorScaleText = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.PCDPaletteScaleText)
+            lColorScaleText = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.enuPalScaleText)
             AddScale(GetPlotScaleArea(mnPlotArea), lColor, lColorScaleText, nNumTicks, afValues, asText, afMinScaleValue, afMaxScaleValue, bDefaultLabels)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -986,8 +986,8 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             nNumRecords = moDP.NumRec
-            lColor = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.PCDPaletteScale)
-            lColorScaleText = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.PCDPaletteScaleText)
+            lColor = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.enuPalScale)
+            lColorScaleText = moGraphManager.OTPicture.Palette(ZenveLor.enuPCDPalette.enuPalScaleText)
             SetFullChartZone()
             ' No ticks, values or labels are passed and default labels are requested, so the scale
             ' is built from the min and max arrays alone.
@@ -1012,7 +1012,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.ZonePrice)
+            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1033,7 +1033,7 @@ Imports ZenveLor
 
             'make sure OTData has Volume
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.ZoneVolume)
+            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1051,7 +1051,7 @@ Imports ZenveLor
             If oSignals Is Nothing Then Exit Sub
 
             SetFullChartZone()
-            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, True, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddSignals(oSignals, afMinScaleValue, afMaxScaleValue, True, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1070,7 +1070,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddText(lRecord, fValue, sText, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.ZonePrice, fWidth, fHeight, lColor, oFont, nFormat)
+            AddText(lRecord, fValue, sText, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, fWidth, fHeight, lColor, oFont, nFormat)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1081,7 +1081,7 @@ Imports ZenveLor
 
         Try
             ' Zero size, no colour, no font and normal format are the defaults passed on.
-            PlotPriceText(lRecord, fValue, sText, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.Normal)
+            PlotPriceText(lRecord, fValue, sText, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.enuTextFormatLeftTop)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1100,7 +1100,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddText(lRecord, fValue, sText, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.ZoneVolume, fWidth, fHeight, lColor, oFont, nFormat)
+            AddText(lRecord, fValue, sText, afMinScaleValue, afMaxScaleValue, False, nScale, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot, fWidth, fHeight, lColor, oFont, nFormat)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1111,7 +1111,7 @@ Imports ZenveLor
         Dim sMsg As String = String.Empty
 
         Try
-            PlotVolumeText(lRecord, fValue, sText, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.Normal)
+            PlotVolumeText(lRecord, fValue, sText, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.enuTextFormatLeftTop)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1127,7 +1127,7 @@ Imports ZenveLor
             If moDP.NumRec = 0 Then Exit Sub
 
             SetFullChartZone()
-            AddText(lRecord, fValue, sText, afScaleMinValue, afScaleMaxValue, True, ZenveLor.enuPlotScale.UserScale, mnPlotArea, fWidth, fHeight, lColor, oFont, nFormat)
+            AddText(lRecord, fValue, sText, afScaleMinValue, afScaleMaxValue, True, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea, fWidth, fHeight, lColor, oFont, nFormat)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1138,7 +1138,7 @@ Imports ZenveLor
 
         Try
             ' Same defaults as the short PlotPriceText.
-            PlotFullText(lRecord, fValue, sText, afScaleMinValue, afScaleMaxValue, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.Normal)
+            PlotFullText(lRecord, fValue, sText, afScaleMinValue, afScaleMaxValue, 0, 0, Nothing, Nothing, ZenveLor.enuTextFormat.enuTextFormatLeftTop)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1156,7 +1156,7 @@ Imports ZenveLor
 
             SetFullChartZone()
 
-            AddCalculatedHistogram(lStartRecord, lEndRecord, fLevel, afValues, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddCalculatedHistogram(lStartRecord, lEndRecord, fLevel, afValues, afScaleMinValue, afScaleMaxValue, True, lLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1175,7 +1175,7 @@ Imports ZenveLor
 
             SetFullChartZone()
 
-            AddCalculatedHistogram(lStartRecord, lEndRecord, fLevel, afValues, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.UserScale, mnPlotArea)
+            AddCalculatedHistogram(lStartRecord, lEndRecord, fLevel, afValues, afScaleMinValue, afScaleMaxValue, True, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleCustom, mnPlotArea)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -1407,8 +1407,8 @@ Imports ZenveLor
         Dim nRecordNumber As Integer
 
         If bConfirm Then
-            oDP = moDP.GetDP(ZenveLor.enuDPConfirmation.BothConfirmAndUnconfirm, mnPeriodicity, mnCompression)
-            oInterDP = moDP.GetDP(ZenveLor.enuDPConfirmation.BothConfirmAndUnconfirm, CType(nPeriodicity, ZenveLor.enuPeriodicity), nCompression)
+            oDP = moDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, mnPeriodicity, mnCompression)
+            oInterDP = moDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, CType(nPeriodicity, ZenveLor.enuPeriodicity), nCompression)
             nRecordNumber = oDP.FindRecordByDate(oInterDP.Date(lRecordNumber))
             If nRecordNumber >= 0 Then
                 GetSignalTBO = afTBO(nRecordNumber)
@@ -1503,14 +1503,14 @@ Imports ZenveLor
 
         Select Case nX1BarPos
             ' Left and right bar edges are half a TBO unit from the centre.
-            Case ZenveLor.enuBarPos.VTBarLeft : nX1Adjust = -0.5F
-            Case ZenveLor.enuBarPos.VTBarCenter : nX1Adjust = 0
-            Case ZenveLor.enuBarPos.VTBarRight : nX1Adjust = 0.5F
+            Case ZenveLor.enuBarPos.enuBarPosLeft : nX1Adjust = -0.5F
+            Case ZenveLor.enuBarPos.enuBarPosMiddle : nX1Adjust = 0
+            Case ZenveLor.enuBarPos.enuBarPosRight : nX1Adjust = 0.5F
         End Select
         Select Case nX2BarPos
-            Case ZenveLor.enuBarPos.VTBarLeft : nX2Adjust = -0.5F
-            Case ZenveLor.enuBarPos.VTBarCenter : nX2Adjust = 0
-            Case ZenveLor.enuBarPos.VTBarRight : nX2Adjust = 0.5F
+            Case ZenveLor.enuBarPos.enuBarPosLeft : nX2Adjust = -0.5F
+            Case ZenveLor.enuBarPos.enuBarPosMiddle : nX2Adjust = 0
+            Case ZenveLor.enuBarPos.enuBarPosRight : nX2Adjust = 0.5F
         End Select
 
         GetTBOInfo(afTBO, -1, -1, nNumRec, Nothing, False, afMinScaleValue, afMaxScaleValue, bScale)
@@ -1651,7 +1651,7 @@ Imports ZenveLor
         moGraphManager.AddGraph(oGraph, nZone)
         mcolGraphs.Add(oGraph)
     End Sub
-    Private Sub AddText(ByVal lRec As Integer, ByVal fY As Single, ByVal sText As String, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single, ByVal bScale As Boolean, ByVal nScale As ZenveLor.enuPlotScale, ByVal nZone As ZenveLor.enuPCDChartZone, Optional ByVal fWidth As Single = 0, Optional ByVal fHeight As Single = 0, Optional ByVal lColor As Object = Nothing, Optional ByRef oFont As Object = Nothing, Optional ByVal nFormat As ZenveLor.enuTextFormat = ZenveLor.enuTextFormat.Normal)
+    Private Sub AddText(ByVal lRec As Integer, ByVal fY As Single, ByVal sText As String, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single, ByVal bScale As Boolean, ByVal nScale As ZenveLor.enuPlotScale, ByVal nZone As ZenveLor.enuPCDChartZone, Optional ByVal fWidth As Single = 0, Optional ByVal fHeight As Single = 0, Optional ByVal lColor As Object = Nothing, Optional ByRef oFont As Object = Nothing, Optional ByVal nFormat As ZenveLor.enuTextFormat = ZenveLor.enuTextFormat.enuTextFormatLeftTop)
 
         Dim afTBO() As Single
         Dim bAdjusted As Boolean
@@ -1762,7 +1762,7 @@ Imports ZenveLor
 
         ' In the volume zone AddFilteredSignal takes the y position from the plot-at value, so
         ' these volume arrays do not set the position there.
-        If nZone = ZenveLor.enuPCDChartZone.ZoneVolume Then
+        If nZone = ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot Then
             afHighValues = moDP.ArrVolume 'y value for sell signals in volume
             afLowValues = moDP.ArrVolume 'y value for buy signals in volume
         Else
@@ -1774,7 +1774,7 @@ Imports ZenveLor
         For nI = 0 To nNumSignals - 1
             ' ZoneActive stands for this plot's own zone. Signals for any other zone are skipped
             ' by this call.
-            nPlotArea = CType(IIf(anSignalsZone(nI) = enuPCDChartZone.ZoneActive, mnPlotArea, anSignalsZone(nI)), ZenveLor.enuPCDChartZone)
+            nPlotArea = CType(IIf(anSignalsZone(nI) = enuPCDChartZone.enuChartZoneSystemPlot, mnPlotArea, anSignalsZone(nI)), ZenveLor.enuPCDChartZone)
             If nPlotArea = nZone Then
                 ' When the data DP differs, the signal record is mapped by date without requiring
                 ' an exact match. A result of -1 drops the signal.
@@ -1787,13 +1787,13 @@ Imports ZenveLor
                 'if bconvert = false then convert record will return -1 if no corresponding dp exists in the local dp
                 If nRecNo >= 0 Then
                     'this corresponds to the signal type
-                    If CInt(anSignals(nI)) And CInt(ZenveLor.enuSignals.enuSignalsBUY) Then
+                    If CInt(anSignals(nI)) And CInt(ZenveLor.enuSignals.enuSignalsLong) Then
                         ' The buy bit is tested first, so a signal with both bits set is drawn as
                         ' a buy only. In the price zone, buys sit at the bar low and sells at the
                         ' bar high.
-                        AddFilteredSignal(afTBO(nRecNo), afLowValues(nRecNo), fValue(nI), nZone, ZenveLor.enuSignals.enuSignalsBUY, nCount, anSignalData, afX, afY)
-                    ElseIf CInt(anSignals(nI)) And CInt(ZenveLor.enuSignals.enuSignalsSELL) Then
-                        AddFilteredSignal(afTBO(nRecNo), afHighValues(nRecNo), fValue(nI), nZone, ZenveLor.enuSignals.enuSignalsSELL, nCount, anSignalData, afX, afY)
+                        AddFilteredSignal(afTBO(nRecNo), afLowValues(nRecNo), fValue(nI), nZone, ZenveLor.enuSignals.enuSignalsLong, nCount, anSignalData, afX, afY)
+                    ElseIf CInt(anSignals(nI)) And CInt(ZenveLor.enuSignals.enuSignalsShort) Then
+                        AddFilteredSignal(afTBO(nRecNo), afHighValues(nRecNo), fValue(nI), nZone, ZenveLor.enuSignals.enuSignalsShort, nCount, anSignalData, afX, afY)
                     End If
                 End If
             End If
@@ -1823,7 +1823,7 @@ Imports ZenveLor
 
         afX(nNumFilteredSignals) = fTBO
         'set plotat as appropriate
-        If nZone = ZenveLor.enuPCDChartZone.ZonePrice Then
+        If nZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Then
             afY(nNumFilteredSignals) = fYValue
         Else
             afY(nNumFilteredSignals) = fPlotAt
@@ -1961,7 +1961,7 @@ Imports ZenveLor
     Private Sub SetFullChartZone()
         'Set the full chart area if it has not yet been set
         'Do not reset Full if being called from custom plot; preserve custom plot area
-        If ((mnPlotType = enuPlotType.EnuPlotTypeCUSTOM) And (mnPlotArea < enuPCDChartZone.ZoneCustom1 Or mnPlotArea > enuPCDChartZone.ZoneCustom16)) Or mnPlotArea = ZenveLor.enuPCDChartZone.ZoneNone Then
+        If ((mnPlotType = enuPlotType.enuPlotTypeIndicator) And (mnPlotArea < enuPCDChartZone.enuChartZonePlot1 Or mnPlotArea > enuPCDChartZone.enuChartZonePlot16)) Or mnPlotArea = ZenveLor.enuPCDChartZone.enuChartZoneNone Then
             ' Runs only for an unassigned zone, or for a custom plot type whose area is outside
             ' the custom zones. An assigned custom zone is kept.
             mnPlotArea = moGraphManager.OTPicture.GetPlotArea(msCaption, mnPlotType)
@@ -1974,26 +1974,26 @@ Imports ZenveLor
     Private Function GetPlotScaleArea(ByVal nPlotArea As ZenveLor.enuPCDChartZone) As ZenveLor.enuPCDChartZone
 
         Select Case nPlotArea
-            Case enuPCDChartZone.ZonePrice : GetPlotScaleArea = enuPCDChartZone.ZonePriceScale
-            Case enuPCDChartZone.ZoneVolume : GetPlotScaleArea = enuPCDChartZone.ZoneVolumeScale
-            Case enuPCDChartZone.ZoneCustom1 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom1Scale
-            Case enuPCDChartZone.ZoneCustom2 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom2Scale
-            Case enuPCDChartZone.ZoneCustom3 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom3Scale
-            Case enuPCDChartZone.ZoneCustom4 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom4Scale
-            Case enuPCDChartZone.ZoneCustom5 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom5Scale
-            Case enuPCDChartZone.ZoneCustom6 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom6Scale
-            Case enuPCDChartZone.ZoneCustom7 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom7Scale
-            Case enuPCDChartZone.ZoneCustom8 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom8Scale
-            Case enuPCDChartZone.ZoneCustom9 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom9Scale
-            Case enuPCDChartZone.ZoneCustom10 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom10Scale
-            Case enuPCDChartZone.ZoneCustom11 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom11Scale
-            Case enuPCDChartZone.ZoneCustom12 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom12Scale
-            Case enuPCDChartZone.ZoneCustom13 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom13Scale
-            Case enuPCDChartZone.ZoneCustom14 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom14Scale
-            Case enuPCDChartZone.ZoneCustom15 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom15Scale
-            Case enuPCDChartZone.ZoneCustom16 : GetPlotScaleArea = enuPCDChartZone.ZoneCustom16Scale
+            Case enuPCDChartZone.enuChartZonePricePlot : GetPlotScaleArea = enuPCDChartZone.enuChartZonePriceScale
+            Case enuPCDChartZone.enuChartZoneVolumePlot : GetPlotScaleArea = enuPCDChartZone.enuChartZoneVolumeScale
+            Case enuPCDChartZone.enuChartZonePlot1 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale1
+            Case enuPCDChartZone.enuChartZonePlot2 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale2
+            Case enuPCDChartZone.enuChartZonePlot3 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale3
+            Case enuPCDChartZone.enuChartZonePlot4 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale4
+            Case enuPCDChartZone.enuChartZonePlot5 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale5
+            Case enuPCDChartZone.enuChartZonePlot6 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale6
+            Case enuPCDChartZone.enuChartZonePlot7 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale7
+            Case enuPCDChartZone.enuChartZonePlot8 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale8
+            Case enuPCDChartZone.enuChartZonePlot9 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale9
+            Case enuPCDChartZone.enuChartZonePlot10 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale10
+            Case enuPCDChartZone.enuChartZonePlot11 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale11
+            Case enuPCDChartZone.enuChartZonePlot12 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale12
+            Case enuPCDChartZone.enuChartZonePlot13 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale13
+            Case enuPCDChartZone.enuChartZonePlot14 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale14
+            Case enuPCDChartZone.enuChartZonePlot15 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale15
+            Case enuPCDChartZone.enuChartZonePlot16 : GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale16
             Case Else
-                GetPlotScaleArea = enuPCDChartZone.ZoneCustom1Scale
+                GetPlotScaleArea = enuPCDChartZone.enuChartZonePlotScale1
         End Select
 
     End Function
@@ -2110,7 +2110,7 @@ Imports ZenveLor
         ' The test reads moDP, but the new DP is derived from oDP. When the symbol differs, oDP is
         ' already the other symbol's DP.
         If moDP.Periodicity <> mnPeriodicity Or moDP.Compression <> mnCompression Then
-            oDP = oDP.GetDP(enuDPConfirmation.BothConfirmAndUnconfirm, mnPeriodicity, mnCompression)
+            oDP = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, mnPeriodicity, mnCompression)
             bAdjusted = True
         End If
 
@@ -2202,7 +2202,7 @@ Imports ZenveLor
         Dim oDP As ZenveLor.COTDPBase
         Dim bAdjusted As Boolean
 
-        nPlotScale = ZenveLor.enuPlotScale.MainPriceScale
+        nPlotScale = ZenveLor.enuPlotScale.enuPlotScalePrice
         afMin = Nothing
         afMax = Nothing
         If Not AdjustDPBySymbol(oDP, bAdjusted) Then Exit Sub
@@ -2210,7 +2210,7 @@ Imports ZenveLor
 
         afMin = oDP.ArrLow
         afMax = oDP.ArrHigh
-        nPlotScale = ZenveLor.enuPlotScale.UserScale
+        nPlotScale = ZenveLor.enuPlotScale.enuPlotScaleCustom
 
     End Sub
     ''' <summary>
@@ -2221,7 +2221,7 @@ Imports ZenveLor
         Dim oDP As ZenveLor.COTDPBase
         Dim bAdjusted As Boolean
 
-        nPlotScale = ZenveLor.enuPlotScale.VolumeScale
+        nPlotScale = ZenveLor.enuPlotScale.enuPlotScaleVolume
         afMin = Nothing
         afMax = Nothing
         If Not AdjustDPBySymbol(oDP, bAdjusted) Then Exit Sub
@@ -2229,7 +2229,7 @@ Imports ZenveLor
 
         afMin = oDP.ArrVolume
         afMax = oDP.ArrVolume
-        nPlotScale = ZenveLor.enuPlotScale.UserScale
+        nPlotScale = ZenveLor.enuPlotScale.enuPlotScaleCustom
 
     End Sub
     Public Property Testing() As Boolean
@@ -2325,9 +2325,9 @@ Imports ZenveLor
             If nStartRecord > nEndRecord Then Exit Sub
 
             ' Same zone and scale choice as PlotPriceIndicator.
-            nPlotArea = CType(IIf(mnPlotArea = ZenveLor.enuPCDChartZone.ZoneNone, ZenveLor.enuPCDChartZone.ZonePrice, mnPlotArea), ZenveLor.enuPCDChartZone)
-            nScale = CType(IIf(nPlotArea = ZenveLor.enuPCDChartZone.ZonePrice, ZenveLor.enuPlotScale.MainPriceScale, ZenveLor.enuPlotScale.UserScale), ZenveLor.enuPlotScale)
-            If nScale = ZenveLor.enuPlotScale.MainPriceScale Then
+            nPlotArea = CType(IIf(mnPlotArea = ZenveLor.enuPCDChartZone.enuChartZoneNone, ZenveLor.enuPCDChartZone.enuChartZonePricePlot, mnPlotArea), ZenveLor.enuPCDChartZone)
+            nScale = CType(IIf(nPlotArea = ZenveLor.enuPCDChartZone.enuChartZonePricePlot, ZenveLor.enuPlotScale.enuPlotScalePrice, ZenveLor.enuPlotScale.enuPlotScaleCustom), ZenveLor.enuPlotScale)
+            If nScale = ZenveLor.enuPlotScale.enuPlotScalePrice Then
                 GetPriceScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
                 AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, alLineColor, nLineStyle, nLineWidth, nScale, nPlotArea)
             Else
@@ -2353,7 +2353,7 @@ Imports ZenveLor
 
             'make sure OTData has priceline
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
-            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, alLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.ZoneVolume)
+            AddCalculatedLine(nStartRecord, nEndRecord, afValues, afMinScaleValue, afMaxScaleValue, False, alLineColor, nLineStyle, nLineWidth, nScale, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -2375,7 +2375,7 @@ Imports ZenveLor
             GetVolumeScaleInformation(afMinScaleValue, afMaxScaleValue, nScale)
             ' Volume polylines always use the volume scale passed here, whatever scale
             ' GetVolumeScaleInformation returned.
-            AddPolyLine(anRecords, afValues, nNumRec, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.VolumeScale, ZenveLor.enuPCDChartZone.ZoneVolume, afMinScaleValue, afMaxScaleValue, False)
+            AddPolyLine(anRecords, afValues, nNumRec, alLineColor, nLineStyle, nLineWidth, ZenveLor.enuPlotScale.enuPlotScaleVolume, ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot, afMinScaleValue, afMaxScaleValue, False)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)

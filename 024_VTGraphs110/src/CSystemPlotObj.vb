@@ -177,7 +177,7 @@ Public Class CSystemPlotObj
     ' Purpose   : Initialize text
     '---------------------------------------------------------------------------------------
     '
-    Public Sub InitializeText(ByVal sName As String, ByVal lRec As Integer, ByVal fValue As Single, ByVal sText As String, ByVal nGraphZone As ZenveLor.enuPCDChartZone, ByVal nPlotScale As ZenveLor.enuPlotScale, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single, Optional ByVal fWidth As Single = 0, Optional ByVal fHeight As Single = 0, Optional ByVal vColor As Object = Nothing, Optional ByRef vFont As Object = Nothing, Optional ByVal nFormat As ZenveLor.enuTextFormat = enuTextFormat.etfLeft)
+    Public Sub InitializeText(ByVal sName As String, ByVal lRec As Integer, ByVal fValue As Single, ByVal sText As String, ByVal nGraphZone As ZenveLor.enuPCDChartZone, ByVal nPlotScale As ZenveLor.enuPlotScale, ByRef afMinScaleValue() As Single, ByRef afMaxScaleValue() As Single, Optional ByVal fWidth As Single = 0, Optional ByVal fHeight As Single = 0, Optional ByVal vColor As Object = Nothing, Optional ByRef vFont As Object = Nothing, Optional ByVal nFormat As ZenveLor.enuTextFormat = enuTextFormat.enuTextFormatLeft)
         Const sPROCEDURE As String = "InitializeText"
         Dim sErrStack As String = String.Empty
         Try
@@ -855,7 +855,7 @@ Public Class CSystemPlotObj
             Const sPROCEDURE As String = "Type"
             Dim sErrStack As String = String.Empty
             Try
-                [Type] = enuGraphType.enuSystemPlotObj
+                [Type] = enuGraphType.enuGraphTypeSystem
 
             Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErrStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrStack, False)
@@ -1025,7 +1025,7 @@ Public Class CSystemPlotObj
             End If
             ' Line width and style come from this object for every type. DrawMultiPolyLine and the
             ' heat map change them again per line or per draw.
-            moPicture.DrawMode = ZenveLor.enuPCDDrawMode.enuUseUserSettings
+            moPicture.DrawMode = ZenveLor.enuPCDDrawMode.enuDrawCopyPen
             moPicture.LineWidth = mnLineWidth
             moPicture.LineStyle = mnLineStyle
             Call DrawPlotObj(nStartRec, nEndRec)
@@ -1089,11 +1089,11 @@ Public Class CSystemPlotObj
                 ' value. Buy signals move by the negative offset and all others by the positive
                 ' one, so the two kinds move apart.
                 Dim fSignalOffset As Single
-                If mnGraphZone = enuPCDChartZone.enuPCDZoneMainGraph_PlotArea Then
+                If mnGraphZone = enuPCDChartZone.enuChartZonePricePlot Then
                     fSignalOffset = moPicture.YDevToUser(0, mlCurrentScale) - moPicture.YDevToUser(10, mlCurrentScale)
                 End If
                 For i = 0 To mnNumSignals - 1
-                    moPicture.DrawSignal(manSignals(i), mafX2(i), mafY2(i) + IIf(manSignals(i) = enuSignals.enuBuySig, -fSignalOffset, fSignalOffset))
+                    moPicture.DrawSignal(manSignals(i), mafX2(i), mafY2(i) + IIf(manSignals(i) = enuSignals.enuSignalsLong, -fSignalOffset, fSignalOffset))
                 Next i
 
             Case enuPlotObjType.enuCalculated 'Draw Calculated
@@ -1183,7 +1183,7 @@ Public Class CSystemPlotObj
                     'Make sure trendline lies in the StartRec to EndRec (view) range
                     If moDP.FindRecordByTBO(mfX2) <= nEndRec AndAlso
                         moDP.FindRecordByTBO(mfX1) <= nEndRec Then
-                        moPicture.Line(enuLine.enuStraight, mfX1, mfY1, mfX2, mfY2, lColor)
+                        moPicture.Line(0, mfX1, mfY1, mfX2, mfY2, lColor)
                     End If
                 End If
 
@@ -1199,7 +1199,7 @@ Public Class CSystemPlotObj
                         Dim fTempX2 As Single = mfX2 - (moPicture.XDevToUser(3, mlCurrentScale) - moPicture.XDevToUser(0, mlCurrentScale))
                         Dim fTempY1 As Single = mfY1 - (moPicture.YDevToUser(3, mlCurrentScale) - moPicture.YDevToUser(0, mlCurrentScale))
                         Dim fTempY2 As Single = mfY2 + (moPicture.YDevToUser(3, mlCurrentScale) - moPicture.YDevToUser(0, mlCurrentScale))
-                        moPicture.Line(enuLine.enuBox, fTempX1, fTempY1,
+                        moPicture.Line(enuLineFlags.B, fTempX1, fTempY1,
                                     fTempX2, fTempY2, mlColor)
                     End If
                 End If
@@ -1211,7 +1211,7 @@ Public Class CSystemPlotObj
                 For i = 0 To nEndRec - mnStartRec
                     If mafValue(i) <> FLRVALUE AndAlso Not Single.IsNaN(mafValue(i)) AndAlso
                         mfLevel <> FLRVALUE AndAlso Not Single.IsNaN(mfLevel) Then
-                        moPicture.Line(enuLine.enuStraight, mafX2(i), mfLevel, mafX2(i), mafValue(i), lColor)
+                        moPicture.Line(0, mafX2(i), mfLevel, mafX2(i), mafValue(i), lColor)
                     End If
                 Next i
                 If mbSelected Then
@@ -1232,7 +1232,7 @@ Public Class CSystemPlotObj
                     'NOT plotting points with value = -3.4028235E+38
                     If mafValue(i) <> FLRVALUE AndAlso Not Single.IsNaN(mafValue(i)) AndAlso
                        mfLevel <> FLRVALUE AndAlso Not Single.IsNaN(mfLevel) Then
-                        moPicture.Line(enuLine.enuStraight, mafX2(i), mfLevel, mafX2(i), mafValue(i), malColor(i))
+                        moPicture.Line(0, mafX2(i), mfLevel, mafX2(i), mafValue(i), malColor(i))
                     End If
                 Next i
                 If mbSelected Then
@@ -1253,7 +1253,7 @@ Public Class CSystemPlotObj
             Case enuPlotObjType.enuVerticalMarker
                 ' The marker is hidden only when its x maps past the view's last record.
                 If moDP.FindRecordByTBO(mfX1) <= nEndRec Then
-                    moPicture.VerticalMarker(enuLine.enuStraight, mfX1, mfY1, mfX1, mfY2, mlColor)
+                    moPicture.VerticalMarker(0, mfX1, mfY1, mfX1, mfY2, mlColor)
                 End If
             Case enuPlotObjType.enuEllipse
                 If mfY1 > -1.0E+20 And mfY1 < 1.0E+20 Then
@@ -1296,17 +1296,17 @@ Public Class CSystemPlotObj
             If manNumPoints(i) = 2 Then 'can be line or box
                 If manBox(i) = 0 Then 'draw a line
                     If moDP.FindRecordByTBO(mafX(i, 0)) <= nEndRec Then
-                        moPicture.Line(enuLine.enuStraight, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
+                        moPicture.Line(0, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
                     End If
                 Else 'can be a rectangle, triangle, etc. box = 1-3, 4-6 or 7
                     ' manBox is a bit set: 1 draws the rectangle, 2 draws both diagonals, so 3
                     ' draws a crossed box. Other bits draw nothing here.
                     If (manBox(i) And 1) <> 0 Then 'draw a rectangle
-                        moPicture.Line(enuLine.enuBox, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
+                        moPicture.Line(enuLineFlags.B, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
                     End If
                     If (manBox(i) And 2) <> 0 Then 'draw an x
-                        moPicture.Line(enuLine.enuStraight, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
-                        moPicture.Line(enuLine.enuStraight, mafX(i, 0), mafY(i, 1), mafX(i, 1), mafY(i, 0), lColor)
+                        moPicture.Line(0, mafX(i, 0), mafY(i, 0), mafX(i, 1), mafY(i, 1), lColor)
+                        moPicture.Line(0, mafX(i, 0), mafY(i, 1), mafX(i, 1), mafY(i, 0), lColor)
                     End If
                 End If
 
@@ -1377,7 +1377,7 @@ Public Class CSystemPlotObj
                 ' between them, inside the margin.
                 fTop = .YUserToDev(fMaxScale, nScale)
                 fBottom = .YUserToDev(fMinScale, nScale)
-                fPosX = IIf(.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft, 0, 1)
+                fPosX = IIf(.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft, 0, 1)
                 'Create parent scale, when the comparison graphs are merged the comparison scale should use
                 'the parent scale of the main graph. The parent scale is the scale that is used to draw the plot area
                 'this scale is used in the numbers between the main graph and the comparison graphs
@@ -1388,10 +1388,10 @@ Public Class CSystemPlotObj
                     .DrawScale = nScale
                     ' DrawScale is set back to nScale for every label, because a grid line drawn
                     ' for the previous label switched it to nScaleParent.
-                    .Text(tLabels(i).sLabel, fPosX, tLabels(i).fValue, 0, 0, mlColorScaleText, Nothing, tLabels(i).nFormat Or enuTextFormat.etfNoPadding)
+                    .Text(tLabels(i).sLabel, fPosX, tLabels(i).fValue, 0, 0, mlColorScaleText, Nothing, tLabels(i).nFormat Or enuTextFormat.enuTextFormatLeftTop)
                     If tLabels(i).bLine Then 'Draw line
                         .DrawScale = nScaleParent
-                        moPicture.Line(enuLine.enuStraight, 0, tLabels(i).fValue, 1, tLabels(i).fValue, tLabels(i).lColor)
+                        moPicture.Line(0, 0, tLabels(i).fValue, 1, tLabels(i).fValue, tLabels(i).lColor)
                     End If
                 Next i
                 ' Both scales live only for this call. mlDrawScale is not involved.
@@ -1444,7 +1444,7 @@ Public Class CSystemPlotObj
         ' leave mlColor stable.
         mlColor = mlColor Or &HFF000000  'Add an alpha value to make it fully opaque to signatures [but NOT necessarily to other color composites.]
         'offset for gap between point and the arrow
-        If mnGraphZone = enuPCDChartZone.enuPCDZoneMainGraph_PlotArea Then
+        If mnGraphZone = enuPCDChartZone.enuChartZonePricePlot Then
             fYOffset = moPicture.YDevToUser(14, mlCurrentScale) - moPicture.YDevToUser(0, mlCurrentScale)
         End If
 
@@ -1513,7 +1513,7 @@ Public Class CSystemPlotObj
             nOriDrawMode = moPicture.DrawMode
             nOriLineStyle = moPicture.LineStyle
             nOriLineWidth = moPicture.LineWidth
-            moPicture.LineStyle = enuLineStyle.enuSolid
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
             moPicture.LineWidth = 1
             ' The mark is computed in device units and drawn with DrawScale 0, and DrawScale is
             ' left at 0 afterwards. So selection marks must come after everything else an object
@@ -1525,7 +1525,7 @@ Public Class CSystemPlotObj
             fDevY = moPicture.YUserToDev(fUserY, mlCurrentScale)
 
             'Draw the selection mark
-            moPicture.Line(enuLine.enuBox, fDevX - 3, fDevY - 3, fDevX + 3, fDevY + 3, HighLightColor(moPicture.BackColor))
+            moPicture.Line(enuLineFlags.B, fDevX - 3, fDevY - 3, fDevX + 3, fDevY + 3, HighLightColor(moPicture.BackColor))
             moPicture.LineStyle = nOriLineStyle
             moPicture.LineWidth = nOriLineWidth
             moPicture.DrawMode = nOriDrawMode
@@ -1603,44 +1603,44 @@ Public Class CSystemPlotObj
     Private Function GetPlotArea(ByVal nPlotScaleArea As ZenveLor.enuPCDChartZone) As ZenveLor.enuPCDChartZone
         'Returns the plot area for the plot scale area
         Select Case nPlotScaleArea
-            Case enuPCDChartZone.enuPCDZoneMainGraph
-                GetPlotArea = enuPCDChartZone.enuPCDZoneMainGraph_PlotArea
-            Case enuPCDChartZone.enuPCDZoneVolume
-                GetPlotArea = enuPCDChartZone.enuPCDZoneVolume_PlotArea
-            Case enuPCDChartZone.enuPCDZone1
-                GetPlotArea = enuPCDChartZone.enuPCDZone1_PlotArea
-            Case enuPCDChartZone.enuPCDZone2
-                GetPlotArea = enuPCDChartZone.enuPCDZone2_PlotArea
-            Case enuPCDChartZone.enuPCDZone3
-                GetPlotArea = enuPCDChartZone.enuPCDZone3_PlotArea
-            Case enuPCDChartZone.enuPCDZone4
-                GetPlotArea = enuPCDChartZone.enuPCDZone4_PlotArea
-            Case enuPCDChartZone.enuPCDZone5
-                GetPlotArea = enuPCDChartZone.enuPCDZone5_PlotArea
-            Case enuPCDChartZone.enuPCDZone6
-                GetPlotArea = enuPCDChartZone.enuPCDZone6_PlotArea
-            Case enuPCDChartZone.enuPCDZone7
-                GetPlotArea = enuPCDChartZone.enuPCDZone7_PlotArea
-            Case enuPCDChartZone.enuPCDZone8
-                GetPlotArea = enuPCDChartZone.enuPCDZone8_PlotArea
-            Case enuPCDChartZone.enuPCDZone9
-                GetPlotArea = enuPCDChartZone.enuPCDZone9_PlotArea
-            Case enuPCDChartZone.enuPCDZone10
-                GetPlotArea = enuPCDChartZone.enuPCDZone10_PlotArea
-            Case enuPCDChartZone.enuPCDZone11
-                GetPlotArea = enuPCDChartZone.enuPCDZone11_PlotArea
-            Case enuPCDChartZone.enuPCDZone12
-                GetPlotArea = enuPCDChartZone.enuPCDZone12_PlotArea
-            Case enuPCDChartZone.enuPCDZone13
-                GetPlotArea = enuPCDChartZone.enuPCDZone13_PlotArea
-            Case enuPCDChartZone.enuPCDZone14
-                GetPlotArea = enuPCDChartZone.enuPCDZone14_PlotArea
-            Case enuPCDChartZone.enuPCDZone15
-                GetPlotArea = enuPCDChartZone.enuPCDZone15_PlotArea
-            Case enuPCDChartZone.enuPCDZone16
-                GetPlotArea = enuPCDChartZone.enuPCDZone16_PlotArea
+            Case enuPCDChartZone.enuChartZonePriceScale
+                GetPlotArea = enuPCDChartZone.enuChartZonePricePlot
+            Case enuPCDChartZone.enuChartZoneVolumeScale
+                GetPlotArea = enuPCDChartZone.enuChartZoneVolumePlot
+            Case enuPCDChartZone.enuChartZonePlotScale1
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot1
+            Case enuPCDChartZone.enuChartZonePlotScale2
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot2
+            Case enuPCDChartZone.enuChartZonePlotScale3
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot3
+            Case enuPCDChartZone.enuChartZonePlotScale4
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot4
+            Case enuPCDChartZone.enuChartZonePlotScale5
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot5
+            Case enuPCDChartZone.enuChartZonePlotScale6
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot6
+            Case enuPCDChartZone.enuChartZonePlotScale7
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot7
+            Case enuPCDChartZone.enuChartZonePlotScale8
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot8
+            Case enuPCDChartZone.enuChartZonePlotScale9
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot9
+            Case enuPCDChartZone.enuChartZonePlotScale10
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot10
+            Case enuPCDChartZone.enuChartZonePlotScale11
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot11
+            Case enuPCDChartZone.enuChartZonePlotScale12
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot12
+            Case enuPCDChartZone.enuChartZonePlotScale13
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot13
+            Case enuPCDChartZone.enuChartZonePlotScale14
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot14
+            Case enuPCDChartZone.enuChartZonePlotScale15
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot15
+            Case enuPCDChartZone.enuChartZonePlotScale16
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot16
             Case Else
-                GetPlotArea = enuPCDChartZone.enuPCDZone1_PlotArea
+                GetPlotArea = enuPCDChartZone.enuChartZonePlot1
         End Select
     End Function
 
@@ -1680,7 +1680,7 @@ Public Class CSystemPlotObj
         FormatNumber_Renamed = Replace(FormatNumber_Renamed, "E-0", "E-")
         ' A space is added before the text on a left scale and after it otherwise. GetScaleLabels
         ' pads custom label texts the same way.
-        If moPicture.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft Then
+        If moPicture.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft Then
             FormatNumber_Renamed = " " & FormatNumber_Renamed
         Else
             FormatNumber_Renamed = FormatNumber_Renamed & " "
@@ -2041,7 +2041,7 @@ Public Class CSystemPlotObj
         Dim fX1 As Single, fX2 As Single, fX3 As Single, fX4 As Single, fX5 As Single
         Dim fY1 As Single, fY2 As Single, fY3 As Single
         Dim fYOffset As Single
-        If mnGraphZone = enuPCDChartZone.enuPCDZoneMainGraph_PlotArea Then
+        If mnGraphZone = enuPCDChartZone.enuChartZonePricePlot Then
             fYOffset = moPicture.YDevToUser(14, mlCurrentScale) - moPicture.YDevToUser(0, mlCurrentScale)
         End If
         Dim fXDev As Single, fYDev As Single, fYOffSet1 As Single
@@ -2166,7 +2166,7 @@ Public Class CSystemPlotObj
         Try
             ' Only the left button changes selection. A hit selects and returns True, and a miss
             ' deselects. Other buttons leave mbSelected alone.
-            If nButton = enuMouseButtons.enuMouseLeft Then
+            If nButton = enuMouseButtons.enuLeftButton Then
                 If MouseSelection(fX, fY) Then
                     mbSelected = True
                     MouseDown = True
@@ -2192,7 +2192,7 @@ Public Class CSystemPlotObj
         Try
             ' The release repeats the test, so after a click the selection matches where the
             ' button was released.
-            If nButton = enuMouseButtons.enuMouseLeft Then
+            If nButton = enuMouseButtons.enuLeftButton Then
                 If MouseSelection(fX, fY) Then
                     mbSelected = True
                     MouseUp = True
@@ -2231,7 +2231,7 @@ Public Class CSystemPlotObj
                 Dim sLabel As String
                 If Len(masLabels(i)) > 0 Then
                     sLabel = masLabels(i)
-                    If moPicture.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft Then
+                    If moPicture.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft Then
                         sLabel = " " & sLabel
                     Else
                         sLabel = sLabel & " "
@@ -2249,10 +2249,10 @@ Public Class CSystemPlotObj
             ' never draw a line. AddLabel skips equal values, so a default never replaces a custom
             ' label at the same value.
             If fMin < 0 And fMax > 0 Then
-                Call AddLabel("", 0, moPicture.Palette(enuPCDPalette.enuPaletteBackground), True, atLabels, GetScaleLabels)
+                Call AddLabel("", 0, moPicture.Palette(enuPCDPalette.enuPalBackground), True, atLabels, GetScaleLabels)
             End If
-            Call AddLabel("", fMin, moPicture.Palette(enuPCDPalette.enuPaletteBackground), False, atLabels, GetScaleLabels)
-            Call AddLabel("", fMax, moPicture.Palette(enuPCDPalette.enuPaletteBackground), False, atLabels, GetScaleLabels)
+            Call AddLabel("", fMin, moPicture.Palette(enuPCDPalette.enuPalBackground), False, atLabels, GetScaleLabels)
+            Call AddLabel("", fMax, moPicture.Palette(enuPCDPalette.enuPalBackground), False, atLabels, GetScaleLabels)
         End If
         Dim j As Integer
         ' The second pass walks the list, which AddLabel keeps sorted by rising value. Removing a
@@ -2348,10 +2348,10 @@ Public Class CSystemPlotObj
         Dim nFormatLeft As enuTextFormat, nFormatRight As enuTextFormat
         ' Horizontal alignment follows the side the price scale is on.
         Dim nFormatBottomPrice As enuTextFormat
-        nFormatLeft = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft, enuTextFormat.etfLeft, enuTextFormat.etfRight)
-        nFormatRight = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft, enuTextFormat.etfLeft, enuTextFormat.etfRight) _
-                           Or enuTextFormat.etfVCenter
-        nFormatBottomPrice = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.ePriceScaleLeft, enuTextFormat.etfBottomLeft, enuTextFormat.etfBottomRight)
+        nFormatLeft = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft, enuTextFormat.enuTextFormatLeft, enuTextFormat.enuTextFormatRight)
+        nFormatRight = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft, enuTextFormat.enuTextFormatLeft, enuTextFormat.enuTextFormatRight) _
+                           Or enuTextFormat.enuTextFormatVCenter
+        nFormatBottomPrice = IIf(moPicture.PriceScalePosition = enuPriceScalePosition.enuPriceScaleLeft, enuTextFormat.enuTextFormatLeftBottom, enuTextFormat.enuTextFormatRightBottom)
 
         ' Find top and bottom positions in device measurements
         Dim fY As Single, fL As Single
@@ -2408,12 +2408,12 @@ Public Class CSystemPlotObj
         ' plot area. Those scales are not destroyed here. Only a scale created in the Else branch
         ' goes into mlDrawScale, which DrawPlotObj and Terminate destroy.
         Select Case mnPlotScale
-            Case enuPlotScale.enuPlotScaleLeft
+            Case enuPlotScale.enuPlotScalePrice
                 'Use the user scale when mnPlotScale is ut_ Scale then
-                mlCurrentScale = moPicture.GetScale(enuPCDChartZone.enuPCDZoneMainGraph_PlotArea)
-            Case enuPlotScale.enuPlotScaleRight
+                mlCurrentScale = moPicture.GetScale(enuPCDChartZone.enuChartZonePricePlot)
+            Case enuPlotScale.enuPlotScaleVolume
                 'Use the user scale when mnPlotScale is ut_ Scale then
-                mlCurrentScale = moPicture.GetScale(enuPCDChartZone.enuPCDZoneVolume_PlotArea)
+                mlCurrentScale = moPicture.GetScale(enuPCDChartZone.enuChartZoneVolumePlot)
             Case Else
                 'Get the minimum and maximum data value for the data points in view
                 Call DetermineMinAndMaxValues(mafMinScaleValue, mafMaxScaleValue, nStartRec, nEndRec, fMinScale, fMaxScale)

@@ -47,7 +47,7 @@ Friend Class frmTrendLineSet
         chkAlert.Text = ZenveLor.modLocalize.TL("A&lert Line")
         lblStyle.Text = ZenveLor.modLocalize.TL("&Style:")
         ' moGraph must already be assigned by Initialize when this runs, or moGraph.Type throws.
-        If moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool Then
+        If moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk Then
             fraEights.Text = ZenveLor.modLocalize.TL("Reward Risk Properties")
             lblDivideBy.Text = ZenveLor.modLocalize.TL("&Reward Risk Ratio:")
         Else
@@ -94,7 +94,7 @@ Friend Class frmTrendLineSet
         ' The property indexes differ by type. PitchFork and GeneralTrendLine use 0 width, 1
         ' colour, 2 style. FlareFibs uses 0 style, 1 width, 2 colour. All others use 100 style,
         ' 101 width, 102 colour. SetGraphSettings must use the same mapping.
-        If moGraph.Type = ZenveLor.enuGraphType.PitchFork OrElse moGraph.Type = ZenveLor.enuGraphType.GeneralTrendLine Then
+        If moGraph.Type = ZenveLor.enuGraphType.enuGraphTypePitchfork OrElse moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeFibonacciExt Then
 
             ' The stored colour has its high byte set on write (Or &HFF000000 in
             ' SetGraphSettings), so it is masked to the low 24 bits before FromOle. For example, a
@@ -105,10 +105,10 @@ Friend Class frmTrendLineSet
             ' setter throw.
             UdLineWidth.Value = moGraph.GetProperties(0)
             ' In this branch the type is never RewardRiskTool, so both labels end up hidden.
-            lblSlash.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-            lblDivisor.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
+            lblSlash.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+            lblDivisor.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
 
-        ElseIf moGraph.Type = ZenveLor.enuGraphType.FlareFibs Then
+        ElseIf moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeOutsideRange Then
             txtColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(moGraph.GetProperties(2)) And &HFFFFFF)
             cboStyle.SelectedIndex = moGraph.GetProperties(0)
             UdLineWidth.Value = moGraph.GetProperties(1)
@@ -118,17 +118,17 @@ Friend Class frmTrendLineSet
             txtColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(moGraph.GetProperties(102)) And &HFFFFFF)
             cboStyle.SelectedIndex = moGraph.GetProperties(100)
             UdLineWidth.Value = moGraph.GetProperties(101)
-            lblSlash.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-            lblDivisor.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
+            lblSlash.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+            lblDivisor.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
         End If
 
         chkShowAccrossTimeframes.CheckState = IIf(moGraph.GetProperties(-9992), 1, 0)
         Select Case moGraph.Type
-            Case ZenveLor.enuGraphType.EightsTool, ZenveLor.enuGraphType.BarChartFibs
+            Case ZenveLor.enuGraphType.enuGraphTypeEights, ZenveLor.enuGraphType.enuGraphTypeFibonacciRetracement
                 'set visibility
                 chkAlert.Visible = False
-                lblDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.EightsTool)
-                txtDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.EightsTool)
+                lblDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights)
+                txtDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights)
                 txtNumExtendBars.Text = CStr(moGraph.GetProperties(53))
                 optExtendLinesToLastBar.Checked = moGraph.GetProperties(51)
                 ' Set explicitly so that exactly one option is checked when property 51 is False.
@@ -136,8 +136,8 @@ Friend Class frmTrendLineSet
                 optExtendLinesBy.Checked = Not optExtendLinesToLastBar.Checked
                 chkPriceLabels.CheckState = IIf(moGraph.GetProperties(52), 1, 0)
                 fraEights.Visible = True
-                lblDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.EightsTool)
-                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.EightsTool)
+                lblDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights)
+                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights)
                 optAbsValues.Visible = True
                 optPercentage.Visible = True
                 optAbsValues.Checked = (CInt(moGraph.GetProperties(11)) = 11)
@@ -147,7 +147,7 @@ Friend Class frmTrendLineSet
                 optAbsValues.Enabled = (chkPriceLabels.CheckState = CheckState.Checked)
                 optPercentage.Enabled = (chkPriceLabels.CheckState = CheckState.Checked)
 
-                If moGraph.Type <> ZenveLor.enuGraphType.EightsTool Then
+                If moGraph.Type <> ZenveLor.enuGraphType.enuGraphTypeEights Then
                     fraExtn.Height = lblDivideBy.Top + 10
                 Else
                     ' Worked example with designer values: 63 + 20 + 10 = 93, so fraEights.Height
@@ -158,7 +158,7 @@ Friend Class frmTrendLineSet
                 fraEights.Height = fraExtn.Top + fraExtn.Height + 10
                 Me.Height = Me.Top + fraEights.Top + fraEights.Height + 20
 
-            Case ZenveLor.enuGraphType.Rectangle, ZenveLor.enuGraphType.Ellipse, ZenveLor.enuGraphType.TrendLine
+            Case ZenveLor.enuGraphType.enuGraphTypeRectangle, ZenveLor.enuGraphType.enuGraphTypeEllipse, ZenveLor.enuGraphType.enuGraphTypeSegment
                 'set visibility
                 lblDivideBy.Visible = False
                 txtDivideBy.Visible = False
@@ -167,13 +167,13 @@ Friend Class frmTrendLineSet
                 chkAlert.Visible = True
                 chkAlert.Enabled = True
                 chkAlert.CheckState = IIf(moGraph.GetProperties(108), 1, 0)
-            Case ZenveLor.enuGraphType.PitchFork, ZenveLor.enuGraphType.CycleLines, ZenveLor.enuGraphType.LineStudy, ZenveLor.enuGraphType.AndrewsPitchfork, ZenveLor.enuGraphType.Gann, ZenveLor.enuGraphType.Candles, ZenveLor.enuGraphType.GeneralTrendLine, ZenveLor.enuGraphType.DoubleCandles, ZenveLor.enuGraphType.LineStudy2, ZenveLor.enuGraphType.LineStudy3, ZenveLor.enuGraphType.LineStudy4, ZenveLor.enuGraphType.LineStudy5, ZenveLor.enuGraphType.FibText, ZenveLor.enuGraphType.FibFanLines, ZenveLor.enuGraphType.Gann2, ZenveLor.enuGraphType.FlareFibs, ZenveLor.enuGraphType.GannSinglePrice
+            Case ZenveLor.enuGraphType.enuGraphTypePitchfork, ZenveLor.enuGraphType.enuGraphTypeCycleLines, ZenveLor.enuGraphType.enuGraphTypeOther, ZenveLor.enuGraphType.enuGraphTypeGannFan, ZenveLor.enuGraphType.enuGraphTypeFibonacciExt, ZenveLor.enuGraphType.enuGraphTypeFibonacciArc, ZenveLor.enuGraphType.enuGraphTypeOutsideRange
                 lblDivideBy.Visible = False
                 txtDivideBy.Visible = False
                 fraEights.Visible = False
                 Me.Height = Me.Top + fraEights.Top + 10
                 chkAlert.Visible = False
-            Case ZenveLor.enuGraphType.HorizontalLine, ZenveLor.enuGraphType.AlertLine, ZenveLor.enuGraphType.CrosshairText, ZenveLor.enuGraphType.CandlePattern
+            Case ZenveLor.enuGraphType.enuGraphTypeSupport, ZenveLor.enuGraphType.enuGraphTypeAlert, ZenveLor.enuGraphType.enuGraphTypeOther
                 lblDivideBy.Visible = False
                 txtDivideBy.Visible = False
                 fraEights.Visible = False
@@ -181,14 +181,14 @@ Friend Class frmTrendLineSet
                 chkAlert.Visible = False
                 ' CrosshairText and CandlePattern get no Set As Default button.
                 ' cmdSetAsDefault_Click would store nothing for them anyway.
-                cmdSetAsDefault.Visible = Not (moGraph.Type = ZenveLor.enuGraphType.CrosshairText) And Not (moGraph.Type = ZenveLor.enuGraphType.CandlePattern)
-            Case ZenveLor.enuGraphType.RewardRiskTool
+                cmdSetAsDefault.Visible = Not (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeOther)
+            Case ZenveLor.enuGraphType.enuGraphTypeRewardRisk
                 chkAlert.Visible = False
                 ' Inside this case these comparisons are always True.
-                lblDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-                txtDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-                lblSlash.Enabled = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-                lblDivisor.Enabled = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
+                lblDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+                txtDivideBy.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+                lblSlash.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+                lblDivisor.Enabled = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
 
                 'set visibility
                 lblDivideBy.Text = ZenveLor.modLocalize.TL("Reward Risk Ratio")
@@ -204,9 +204,9 @@ Friend Class frmTrendLineSet
                 optPercentage.Enabled = (chkPriceLabels.CheckState = CheckState.Checked)
                 fraEights.Visible = True
                 fraEights.Text = ZenveLor.modLocalize.TL("Reward Risk Properties")
-                lblDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
-                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool)
+                lblDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
+                txtDivideBy.Visible = (moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk)
                 ' The ratio lives in property 1, which the reward/risk tool does not use for line
                 ' colour because it takes the 100 to 102 branch. It is read back as shown and
                 ' written with CSng.
@@ -337,23 +337,23 @@ Friend Class frmTrendLineSet
 
             '-- create a graph of same type to hold settings
             Select Case moGraph.Type
-                Case ZenveLor.enuGraphType.Rectangle, ZenveLor.enuGraphType.HorizontalLine, ZenveLor.enuGraphType.Ellipse, ZenveLor.enuGraphType.TrendLine
+                Case ZenveLor.enuGraphType.enuGraphTypeRectangle, ZenveLor.enuGraphType.enuGraphTypeSupport, ZenveLor.enuGraphType.enuGraphTypeEllipse, ZenveLor.enuGraphType.enuGraphTypeSegment
                     oGraph = New CDrawTrendline
                     ' The edited type is passed to the new object before SetGraphSettings and
                     ' SetDefaultSettings read oGraph.Type. CDrawTrendline is used for four
                     ' different types.
                     oGraph.SetProperties(-9996, moGraph.Type)
-                Case ZenveLor.enuGraphType.AlertLine
+                Case ZenveLor.enuGraphType.enuGraphTypeAlert
                     oGraph = New CDrawAlert()
-                Case ZenveLor.enuGraphType.EightsTool, ZenveLor.enuGraphType.BarChartFibs
+                Case ZenveLor.enuGraphType.enuGraphTypeEights, ZenveLor.enuGraphType.enuGraphTypeFibonacciRetracement
                     oGraph = New CDrawEights
                     ' As above, the edited type is given to the new object before its settings are
                     ' written.
                     oGraph.SetProperties(57, moGraph.Type)
-                Case ZenveLor.enuGraphType.RewardRiskTool
+                Case ZenveLor.enuGraphType.enuGraphTypeRewardRisk
                     oGraph = New CDrawRewardRisk
                 ' No defaults are stored for these types or for any type not listed above.
-                Case ZenveLor.enuGraphType.Text, ZenveLor.enuGraphType.Crosshair, ZenveLor.enuGraphType.VerticalLine, ZenveLor.enuGraphType.Arrow
+                Case ZenveLor.enuGraphType.enuGraphTypeText, ZenveLor.enuGraphType.enuGraphTypeOther, ZenveLor.enuGraphType.enuGraphTypeVLine, ZenveLor.enuGraphType.enuGraphTypeArrow
                     Exit Sub
                 Case Else
                     'do nothing...can't handle
@@ -394,11 +394,11 @@ Friend Class frmTrendLineSet
     ''' </summary>
     Private Sub SetGraphSettings(ByVal oGraph As ZenveLor.IOTGraph)
 
-        If oGraph.Type = ZenveLor.enuGraphType.PitchFork OrElse oGraph.Type = ZenveLor.enuGraphType.GeneralTrendLine Then
+        If oGraph.Type = ZenveLor.enuGraphType.enuGraphTypePitchfork OrElse oGraph.Type = ZenveLor.enuGraphType.enuGraphTypeFibonacciExt Then
             oGraph.SetProperties(2, cboStyle.SelectedIndex)
             oGraph.SetProperties(0, System.Convert.ToInt16(UdLineWidth.Value))
             oGraph.SetProperties(1, System.Drawing.ColorTranslator.ToOle(txtColor.BackColor) Or &HFF000000)
-        ElseIf oGraph.Type = ZenveLor.enuGraphType.FlareFibs Then
+        ElseIf oGraph.Type = ZenveLor.enuGraphType.enuGraphTypeOutsideRange Then
             oGraph.SetProperties(0, cboStyle.SelectedIndex)
             oGraph.SetProperties(1, System.Convert.ToInt16(UdLineWidth.Value))
             oGraph.SetProperties(2, System.Drawing.ColorTranslator.ToOle(txtColor.BackColor) Or &HFF000000)
@@ -408,12 +408,12 @@ Friend Class frmTrendLineSet
             oGraph.SetProperties(102, System.Drawing.ColorTranslator.ToOle(txtColor.BackColor) Or &HFF000000)
         End If
         Select Case oGraph.Type
-            Case ZenveLor.enuGraphType.EightsTool, ZenveLor.enuGraphType.BarChartFibs, ZenveLor.enuGraphType.RewardRiskTool
-                If oGraph.Type = ZenveLor.enuGraphType.EightsTool Then
+            Case ZenveLor.enuGraphType.enuGraphTypeEights, ZenveLor.enuGraphType.enuGraphTypeFibonacciRetracement, ZenveLor.enuGraphType.enuGraphTypeRewardRisk
+                If oGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights Then
                     'reward/risk tool now uses an abstracted divide by that changes with price changes
                     oGraph.SetProperties(50, CShort(txtDivideBy.Text))
                     oGraph.SetProperties(108, CBool(chkAlert.CheckState))
-                ElseIf oGraph.Type = ZenveLor.enuGraphType.RewardRiskTool Then
+                ElseIf oGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk Then
                     oGraph.SetProperties(1, CSng(txtDivideBy.Text))
                 End If
                 ' Only the checked option is written, each under its own index, 11 or 12.
@@ -428,7 +428,7 @@ Friend Class frmTrendLineSet
                 ' CheckInput bounds this to 1 to 32000, which is inside the Short range of -32768
                 ' to 32767, so the conversion cannot overflow.
                 oGraph.SetProperties(53, CShort(txtNumExtendBars.Text))
-            Case ZenveLor.enuGraphType.Rectangle, ZenveLor.enuGraphType.Ellipse, ZenveLor.enuGraphType.TrendLine
+            Case ZenveLor.enuGraphType.enuGraphTypeRectangle, ZenveLor.enuGraphType.enuGraphTypeEllipse, ZenveLor.enuGraphType.enuGraphTypeSegment
                 oGraph.SetProperties(108, CBool(chkAlert.CheckState))
         End Select
 
@@ -444,7 +444,7 @@ Friend Class frmTrendLineSet
         ' assignment of True.
         CheckInput = False
         '** need to enter correct size if 8's
-        If moGraph.Type = ZenveLor.enuGraphType.EightsTool Or moGraph.Type = ZenveLor.enuGraphType.BarChartFibs Or moGraph.Type = ZenveLor.enuGraphType.RewardRiskTool Then
+        If moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights Or moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeFibonacciRetracement Or moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk Then
             ' The upper limit must stay at or below 32767, because the value is later converted
             ' with CShort.
             If Not (CheckInteger(txtNumExtendBars, 1, 32000)) Then
@@ -452,7 +452,7 @@ Friend Class frmTrendLineSet
             End If
             ' Only EightsTool checks the divide-by field. For other types that field is hidden or
             ' disabled.
-            If moGraph.Type = ZenveLor.enuGraphType.EightsTool Then
+            If moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights Then
                 If Not (CheckInteger(txtDivideBy, 1, 16)) Then
                     GoTo CheckInputExit
                 End If

@@ -8,6 +8,14 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Public Class CPatternCandle
     Inherits CPatternBase
+
+    Public Sub New()
+        InitializeDescription("Candlesticks", "CAN", "Every one-, two-, three- and five-bar candlestick pattern: hammer, piercing, engulfing, harami, inverted hammer, doji star, counterattack, kicking, stars, three inside and outside, belt hold, soldiers and crows, tasuki, three methods, stick sandwich and their bearish forms. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
 #Region " Inherited Methods and Properties "
 
 
@@ -186,7 +194,7 @@ Public Class CPatternCandle
             oDPBase = CType(oDP, COTDPBase)
             ' oDP must be a COTDPBase. Otherwise CType throws, and the filter decides whether the
             ' exception is logged here.
-            oCalc = oDPBase.GetDPCalculation(enuDPCalculationType.PointAndFigure, Term:=enuTerm.Term1, CalculationParams:=alngParams)
+            oCalc = oDPBase.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, nTerm:=enuTerm.enuTermShort, afParam:=alngParams)
 
             'Calculate the PNF data
             oCalc.PointAndFigureData(tColumnGroup, nNumMovements, tBoxGroup, nNumPNFBoxes, alngPNFBoxesDates)
@@ -312,7 +320,7 @@ Public Class CPatternCandle
 
             'Get the DP Calculation
             oDPBase = CType(oDP, COTDPBase)
-            oCalc = oDPBase.GetDPCalculation(enuDPCalculationType.PointAndFigure, Term:=enuTerm.Term1, CalculationParams:=alngParams)
+            oCalc = oDPBase.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, nTerm:=enuTerm.enuTermShort, afParam:=alngParams)
 
             'Calculate the PNF data
             oCalc.PointAndFigureData(tColumnGroup, nNumMovements, tBoxGroup, nNumPNFBoxes, alngPNFBoxesDates)
@@ -419,7 +427,7 @@ Public Class CPatternCandle
                 With oCalcs(i)
                     ' Index 1 selects the Buy line style. Every other direction uses index 0, so
                     ' manLineColor, manLineStyle and manLineWidth need at least two entries.
-                    nDirection = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.Buy, 1, 0))
+                    nDirection = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
                     ' GetExtremes fills skVal before svVal, but the plot takes them as svVal then
                     ' skVal. Keep this pairing consistent with PlotSpecificPattern.
                     modPatternUtils.GetExtremes(oDP, .nStartRec, .nEndRec, skVal, svVal, nMinRec, nMaxRec)
@@ -450,7 +458,7 @@ Public Class CPatternCandle
 
             ' Only the direction is read from tResult. The rectangle spans the nStartRec and
             ' nEndRec arguments, not any records held in tResult.
-            nDirection = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Buy, 1, 0))
+            nDirection = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
             ' The extremes are swapped into the plot call in the same way as in PlotAllPatterns.
             modPatternUtils.GetExtremes(oDP, nStartRec, nEndRec, sKVal, sVal, nMinRec, nMaxRec)
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, sVal, sKVal, manLineColor(nDirection), manLineStyle(nDirection), manLineWidth(nDirection))

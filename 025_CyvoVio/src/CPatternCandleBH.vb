@@ -15,6 +15,14 @@ Imports CyvoVio.modPatternUtils.enuCandleType
 Public Class CPatternCandleBH
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Belt Hold", "BH", "Bullish and bearish belt holds. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     ''' <summary>
     ''' If a filtered exception is caught, it is logged and the function returns False with
     ''' sErrorDescription unchanged.
@@ -148,7 +156,7 @@ Public Class CPatternCandleBH
             anParams(2) = CInt(mafParamValue(1))
             anParams(3) = mnNumBarsToRun
 
-            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigureData, enuTerm.Base, anParams)
+            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, anParams)
             oCalc.PointAndFigureData(aColumn, nLevels, aBox, nMode, anPnFPrice)
             ' Both values at zero means the point-and-figure data could not be built, so no
             ' results are returned.
@@ -223,7 +231,7 @@ Public Class CPatternCandleBH
             anParams(2) = CInt(mafParamValue(1))
             anParams(3) = mnNumBarsToRun
 
-            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigureData, enuTerm.Base, anParams)
+            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, anParams)
             oCalc.PointAndFigureData(aColumn, nLevels, aBox, nMode, anPnFPrice)
             If nLevels = 0 And nMode = 0 Then
                 ' Not enough data
@@ -273,7 +281,7 @@ Public Class CPatternCandleBH
             If aPatternData Is Nothing OrElse aPatternData.Length = 0 Then Exit Sub
             For i = 0 To aPatternData.Length - 1
                 ' Bullish patterns use colour slot 1; every other direction uses slot 0.
-                nLineColor = IIf(aPatternData(i).nDirection = enuSignalSign.Bullish, 1, 0)
+                nLineColor = IIf(aPatternData(i).nDirection = enuSignalSign.enuLong, 1, 0)
                 ' The rectangle's vertical extent is whatever nLow and nHigh GetExtremes leaves
                 ' for the pattern's bars.
                 GetExtremes(oDP, aPatternData(i).nStartRec, aPatternData(i).nEndRec, nLow, nHigh, nLowLine, nHighLine)
@@ -304,7 +312,7 @@ Public Class CPatternCandleBH
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
 
 
-            nLineColor = IIf(tResult.nDirection = enuSignalSign.Bullish, 1, 0)
+            nLineColor = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
             GetExtremes(oDP, nStartRec, nEndRec, nLow, nHigh, nLowLine, nHighLine)
             ' The rectangle spans the nStartRec and nEndRec arguments. tResult only picks the
             ' colour, style and width.

@@ -7,6 +7,14 @@ Imports ZenveLor
 ''' </summary>
 Public Class CPatternCandleCA : Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Counterattack", "CA", "Bullish and bearish counterattack lines. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sNativeInfo As String = String.Empty
@@ -53,8 +61,7 @@ Public Class CPatternCandleCA : Inherits CPatternBase
         Try
             ' This class exposes exactly one code, "All". The bullish and bearish searches
             ' both run no matter which code is requested.
-            ReDim GetAllPatternCodes(0)
-            GetAllPatternCodes(0) = "All"
+            GetAllPatternCodes = New String() {"All"}
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -124,7 +131,7 @@ Public Class CPatternCandleCA : Inherits CPatternBase
             afBOIPnFParams(3) = mnNumBarsToRun
 
             objOTDP = oDP
-            objCalc = objOTDP.GetDPCalculation(enuDPCalculationType.PointAndFigureSetup, 1, afBOIPnFParams)
+            objCalc = objOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, 1, afBOIPnFParams)
 
             objCalc.PointAndFigureData(atPnFData, nNumPnFData, atPnFBOI, nNumPnFBOI, aatPnFBOIEvents)
             ' An early exit leaves the return value as Nothing, not an empty array. Callers
@@ -248,7 +255,7 @@ Public Class CPatternCandleCA : Inherits CPatternBase
             afBOIPnFParams(3) = mnNumBarsToRun
 
             objOTDP = oDP
-            objCalc = objOTDP.GetDPCalculation(enuDPCalculationType.PointAndFigureSetup, 1, afBOIPnFParams)
+            objCalc = objOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, 1, afBOIPnFParams)
 
             objCalc.PointAndFigureData(atPnFData, nNumPnFData, atPnFBOI, nNumPnFBOI, aatPnFBOIEvents)
             If nNumPnFData = 0 And nNumPnFBOI = 0 Then
@@ -342,7 +349,7 @@ Public Class CPatternCandleCA : Inherits CPatternBase
 
             For nIndex = 0 To atPattern.Length - 1
                 ' Index 1 selects the buy color. Every other direction uses index 0.
-                nDir = CInt(IIf(atPattern(nIndex).nDirection = CPatternBase.enuSignalSign.BUY, 1, 0))
+                nDir = CInt(IIf(atPattern(nIndex).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
                 ' The rectangle spans the highest high and lowest low over the pattern's bars.
                 ' The returned bar indexes are not used.
                 Call GetExtremes(oDP, atPattern(nIndex).nStartRec, atPattern(nIndex).nEndRec, sngHi, sngLo, nHiIndex, nLoIndex)
@@ -378,7 +385,7 @@ Public Class CPatternCandleCA : Inherits CPatternBase
                 Exit Sub
             End If
 
-            nDir = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.BUY, 1, 0))
+            nDir = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
             Call GetExtremes(oDP, nStartRec, nEndRec, sngHi, sngLo, nHiIndex, nLoIndex)
             ' Color, style and width are all picked by direction here. Index 1 is buy, 0 is
             ' anything else.

@@ -7,6 +7,14 @@ Imports ZenveLor
 Public Class CPatternCandleDS
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Doji Star", "DS", "Bullish and bearish doji stars. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sTrace As String
 
@@ -134,7 +142,7 @@ Public Class CPatternCandleDS
             oDPLocal = oDP
             ' The four values in afPnFParams are passed to the point-and-figure calculation for
             ' term 1.
-            oPnFCalc = oDPLocal.GetDPCalculation((enuDPCalculationType.enuDPCalcTypePnF), enuTerm.enuTerm1Calc, afPnFParams)
+            oPnFCalc = oDPLocal.GetDPCalculation((enuDPCalculationType.enuDPCalculationTypePointAndFigure), enuTerm.enuTermShort, afPnFParams)
 
             'Access to the figures - the biggest responsibility here is to follow duplications rule correctly
             oPnFCalc.PointAndFigureData(aoColumn, nNumColumns, aoBox, nNumBoxes, aatPnF)
@@ -242,7 +250,7 @@ Public Class CPatternCandleDS
             afPnFParams(3) = mnNumBarsToRun
 
             oDPLocal = oDP
-            oPnFCalc = oDPLocal.GetDPCalculation((enuDPCalculationType.enuDPCalcTypePnF), enuTerm.enuTerm1Calc, afPnFParams)
+            oPnFCalc = oDPLocal.GetDPCalculation((enuDPCalculationType.enuDPCalculationTypePointAndFigure), enuTerm.enuTermShort, afPnFParams)
 
             'Access to the figures - the biggest responsibility here is to follow duplications rule correctly
             oPnFCalc.PointAndFigureData(aoColumn, nNumColumns, aoBox, nNumBoxes, aatPnF)
@@ -322,7 +330,7 @@ Public Class CPatternCandleDS
             For i = 0 To atData.Length - 1 'Keep within the array bounds
                 ' Index 1 is used for bullish patterns and 0 for every other direction, so
                 ' manLineColor needs at least two entries.
-                nBullBearInd = CInt(IIf(atData(i).nDirection = enuSignalSign.Bullish, 1, 0))
+                nBullBearInd = CInt(IIf(atData(i).nDirection = enuSignalSign.enuLong, 1, 0))
                 ' The rectangle spans the lowest low and highest high between the pattern's start
                 ' and end records.
                 GetExtremes(oDP, atData(i).nStartRec, atData(i).nEndRec, nLow, nHigh, nHighBar, nLowBar)
@@ -354,7 +362,7 @@ Public Class CPatternCandleDS
 
             ' Style and width are picked by direction here as well as colour, so all three arrays
             ' need entries 0 and 1.
-            nBullBearInd = CInt(IIf(tResult.nDirection = enuSignalSign.Bullish, 1, 0))
+            nBullBearInd = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0))
             ' The bounds come from the nStartRec and nEndRec arguments, not from the records
             ' stored in tResult.
             GetExtremes(oDP, nStartRec, nEndRec, nLow, nHigh, nHighBar, nLowBar)

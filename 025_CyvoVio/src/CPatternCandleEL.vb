@@ -10,6 +10,14 @@ Imports ZenveLor
 Public Class CPatternCandleEL
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Engulfing Lines", "EL", "Bullish and bearish engulfing lines. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sPatternCode As String = String.Empty
         Try
@@ -145,7 +153,7 @@ Public Class CPatternCandleEL
             adblPnFParams(2) = CInt(mafParamValue(1)) 'Reversal size
             ' The range is the number of bars the agent is set to run over.
             adblPnFParams(3) = mnNumBarsToRun 'Range
-            oPnF = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, adblPnFParams)
+            oPnF = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, adblPnFParams)
             oPnF.PointAndFigureData(aPnFColumns, nNumPnFColumns, aPnFBoxes, nNumPnFBoxes, adblPnFValues)
 
             ' Both counts must be zero to stop here; a point-and-figure result with columns
@@ -249,7 +257,7 @@ Public Class CPatternCandleEL
             adblPnFParams(1) = mafParamValue(0) 'Box size
             adblPnFParams(2) = CInt(mafParamValue(1)) 'Reversal size
             adblPnFParams(3) = mnNumBarsToRun 'Range
-            oPnF = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Term1, adblPnFParams)
+            oPnF = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, adblPnFParams)
             oPnF.PointAndFigureData(aPnFColumns, nNumPnFColumns, aPnFBoxes, nNumPnFBoxes, adblPnFValues)
 
             If nNumPnFColumns = 0 And nNumPnFBoxes = 0 Then Return Nothing
@@ -317,7 +325,7 @@ Public Class CPatternCandleEL
             For nPatternIndex As Integer = 0 To aPatternData.Length - 1
                 With aPatternData(nPatternIndex)
                     ' Buy patterns use colour entry 1; every other direction uses entry 0.
-                    nColor = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.enuBuy, 1, 0))
+                    nColor = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
 
                     ' The rectangle height comes from the lowest low and highest high across
                     ' the pattern's bars.
@@ -349,7 +357,7 @@ Public Class CPatternCandleEL
                 Exit Sub
             End If
 
-            nColor = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuBuy, 1, 0))
+            nColor = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
 
             modPatternUtils.GetExtremes(oDP, nStartRec, nEndRec, dblLo, dblHi, nLoIndex, nHiIndex)
             ' Here colour, style and width all follow the direction. The rectangle spans the

@@ -9,6 +9,14 @@ Imports ZenveLor
 Public Class CPatternCandleHAM
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Harami", "HAM", "Bullish and bearish harami. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 #Region "Inherited Properties/Methods"
 
     ''' <summary>
@@ -150,7 +158,7 @@ Public Class CPatternCandleHAM
             ' When afParams is built, the second parameter goes through CInt, which rounds to
             ' nearest with ties to even. So 3.7 becomes 4 and 2.5 becomes 2, and the result is
             ' stored back as a Single.
-            Dim oCalcPnFDP As CCalculationsBase = oPnFDP.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.DP, afParams)
+            Dim oCalcPnFDP As CCalculationsBase = oPnFDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
 
             Dim apPointF() As CPNFColumn = Nothing
             Dim nNumY As Integer = 0
@@ -239,7 +247,7 @@ Public Class CPatternCandleHAM
 
             ' The PnF DP
             Dim oPnFDP As COTDPBase = CType(oDP, COTDPBase)
-            Dim oCalcPnFDP As CCalculationsBase = oPnFDP.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.DP, afParams)
+            Dim oCalcPnFDP As CCalculationsBase = oPnFDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
 
             Dim apPointF() As CPNFColumn = Nothing
             Dim nNumY As Integer = 0
@@ -332,7 +340,7 @@ Public Class CPatternCandleHAM
 
                     ' Colour index 1 is used for the Positive direction. Every other direction
                     ' uses index 0. Line style and width here always use index 0.
-                    nColor = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.Positive, 1, 0))
+                    nColor = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
                     ' The rectangle spans the highest high and lowest low from the pattern's start
                     ' record to its end record.
                     GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nHighRec, nLowRec)
@@ -355,7 +363,7 @@ Public Class CPatternCandleHAM
         Try
 
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
-            Dim nColor As Integer = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Positive, 1, 0))
+            Dim nColor As Integer = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
             Dim fHigh As Single
             Dim fLow As Single
             Dim nHighRec As Integer

@@ -15,6 +15,14 @@ Imports ZenveLor
 Public Class CPatternCandleHMR
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Hammer", "HMR", "Hammer in a falling market and hanging man in a rising one. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     ''' <summary>
     ''' Both pattern parameters must be set before any search runs.
     ''' </summary>
@@ -131,7 +139,7 @@ Public Class CPatternCandleHMR
 
             ' FindAllPatterns builds the same four parameters. Keep them matching so both methods
             ' scan against the same P&F chart.
-            Dim cCalc As CCalculationsBase = cDPO.GetDPCalculation(enuDPCalculationType.DP_PF, enuTerm.Short, aNextParams)
+            Dim cCalc As CCalculationsBase = cDPO.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, aNextParams)
 
             '
             '  Define the P&F chart that the P&F patterns will be found
@@ -244,7 +252,7 @@ Public Class CPatternCandleHMR
 
             Dim cDPO As COTDPBase = CType(oDP, COTDPBase)
 
-            Dim cCalc As CCalculationsBase = cDPO.GetDPCalculation(enuDPCalculationType.DP_PF, enuTerm.Short, aNextParams)
+            Dim cCalc As CCalculationsBase = cDPO.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, aNextParams)
 
             '
             '  Define the P&F chart that the P&F patterns will be found
@@ -358,7 +366,7 @@ Public Class CPatternCandleHMR
 
                 ' Bullish patterns take colour entry 1 and every other direction takes entry 0, so
                 ' manLineColor needs at least two entries. IIf returns an Object, hence the CInt.
-                nColor = CInt(IIf(atPatterns(nI).nDirection = enuSignalSign.Bullish, 1, 0))
+                nColor = CInt(IIf(atPatterns(nI).nDirection = enuSignalSign.enuLong, 1, 0))
 
                 ' The rectangle's vertical extent is the lowest and highest price over the
                 ' pattern's bars.
@@ -393,7 +401,7 @@ Public Class CPatternCandleHMR
             Dim nColor, nHigh, nLow As Integer
             Dim fMax, fMin As Single
 
-            nColor = CInt(IIf(tResult.nDirection = enuSignalSign.Bullish, 1, 0))
+            nColor = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0))
 
             ' The rectangle spans the nStartRec to nEndRec passed in; tResult supplies only the
             ' direction.

@@ -6,6 +6,14 @@ Imports ZenveLor
 ''' </summary>
 Public Class CPatternCandleIHM
     Inherits CPatternBase
+
+    Public Sub New()
+        InitializeDescription("Inverted Hammer", "IHM", "Inverted hammer (bullish) and shooting star (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
     '*****************************************************************************************************************************************
     '						HELP FUNCTIONS
     '*****************************************************************************************************************************************
@@ -266,7 +274,7 @@ Public Class CPatternCandleIHM
                 With tPatternData(i)
                     ' IIf returns Object, converted here to Integer; colour index 1 marks bullish
                     ' patterns, index 0 every other direction.
-                    nIndex = IIf(.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
+                    nIndex = IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
                     modPatternUtils.GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nEndIndex, nStartIndex)
 
                     oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nIndex), manLineStyle(0), manLineWidth(0))
@@ -294,7 +302,7 @@ Public Class CPatternCandleIHM
 
             Dim fHigh, fLow As Single
             Dim i, nStartIndex, nEndIndex As Integer
-            i = IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
+            i = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
             ' GetExtremes gets fLow, fHigh here in the reverse order from PlotAllPatterns, and
             ' PlotPriceEngulfRect below gets them reversed as well, so both methods pass
             ' GetExtremes' fifth argument first and its fourth second.

@@ -9,6 +9,14 @@ Imports CyvoVio.modPatternUtils
 Public Class CPatternCandleKCK
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Kicking", "KCK", "Bullish and bearish kicking. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     'You can access these arrays to enumerate the data/spec for the specific calculation.
     '    However, do not alter them since doing it could screw up the normal processing of the calculation.
     'You can change the values in mafParamValue() to change the parameters for the specific calculation.
@@ -157,7 +165,7 @@ Public Class CPatternCandleKCK
             ' from this cast object.
             Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
             Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation( _
-                ZenveLor.enuDPCalculationType.PNF, enuTerm.Primary, afParamsDP)
+                ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParamsDP)
 
             Dim optLines() As CPNFBox
             Dim anBoxSize As Integer
@@ -285,7 +293,7 @@ Public Class CPatternCandleKCK
             afParamsDP(3) = mnNumBarsToRun
             Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
             Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation( _
-                ZenveLor.enuDPCalculationType.PNF, enuTerm.Primary, afParamsDP)
+                ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParamsDP)
 
             Dim optLines() As CPNFBox
             Dim anBoxSize As Integer
@@ -399,7 +407,7 @@ Public Class CPatternCandleKCK
                 With patterns(nx)
                     ' IIf returns an Object that is converted to Integer. Any direction other than
                     ' Positive, including neutral, maps to 0.
-                    nDirection = IIf(.nDirection = enuSignalSign.Positive, 1, 0)
+                    nDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
                     Call GetExtremes(oDP, .nStartRec, .nEndRec, fTopPrice, fBottomPrice, nBottomBar, nTopBar)
                     ' Only the colour follows direction. Line style and width always use entry 0.
                     oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fBottomPrice, fTopPrice, manLineColor(nDirection), manLineStyle(0), manLineWidth(0))
@@ -438,7 +446,7 @@ Public Class CPatternCandleKCK
 
             With tResult
 
-                nDirection = IIf(.nDirection = enuSignalSign.Positive, 1, 0)
+                nDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
                 Call GetExtremes(oDP, nStartRec, nEndRec, fTopPrice, fBottomPrice, nBottomBar, nTopBar)
                 ' Colour, line style and line width are all indexed by direction here: 1 for
                 ' positive, 0 otherwise.

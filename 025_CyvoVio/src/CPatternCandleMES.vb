@@ -6,6 +6,14 @@ Imports ZenveLor
 Public Class CPatternCandleMES
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Morning and Evening Star", "MES", "Morning star (bullish) and evening star (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 
 #Region "Public Properties and Methods"
 
@@ -154,7 +162,7 @@ Public Class CPatternCandleMES
 
             ' The calculation reads these four slots by position: model type, the first parameter,
             ' the second parameter and the bar count. Keep the order.
-            aoPnFCalculationParams(0) = enuPnFModelType.HighLowModel
+            aoPnFCalculationParams(0) = 2
             aoPnFCalculationParams(1) = mafParamValue(0)
             ' CInt rounds half to even before the value is stored back as Single. For example, 2.5
             ' becomes 2 and 3.5 becomes 4.
@@ -167,8 +175,8 @@ Public Class CPatternCandleMES
             ' through that type.
             oTBODP = oDP
             Dim oCalculations As CCalculationsBase
-            oCalculations = oTBODP.GetDPCalculation(enuDPCalculationType.PointAndFigure, _
-                enuTerm.Day, aoPnFCalculationParams)
+            oCalculations = oTBODP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, _
+                enuTerm.enuTermShort, aoPnFCalculationParams)
 
             oCalculations.PointAndFigureData(aoColumns, nPnFBarSizeModel, aoBoxes, nPnFCalculationModel, apnfData)
             ' If both returned models are zero, no patterns are searched and the caller gets
@@ -264,7 +272,7 @@ Public Class CPatternCandleMES
             Dim atPatternResults As TypePatternResult() = Nothing
 
 
-            aoPnFCalculationParams(0) = enuPnFModelType.HighLowModel
+            aoPnFCalculationParams(0) = 2
             aoPnFCalculationParams(1) = mafParamValue(0)
             aoPnFCalculationParams(2) = CInt(mafParamValue(1))
             aoPnFCalculationParams(3) = mnNumBarsToRun
@@ -272,8 +280,8 @@ Public Class CPatternCandleMES
             Dim oTBODP As COTDPBase
             oTBODP = oDP
             Dim oCalculations As CCalculationsBase
-            oCalculations = oTBODP.GetDPCalculation(enuDPCalculationType.PointAndFigure, _
-                enuTerm.Day, aoPnFCalculationParams)
+            oCalculations = oTBODP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, _
+                enuTerm.enuTermShort, aoPnFCalculationParams)
 
             oCalculations.PointAndFigureData(aoColumns, nPnFBarSizeModel, aoBoxes, nPnFCalculationModel, apnfData)
             If nPnFBarSizeModel = 0 And nPnFCalculationModel = 0 Then
@@ -350,7 +358,7 @@ Public Class CPatternCandleMES
                 Dim i As Integer
                 ' A bullish pattern uses index 1. Every other direction, bearish included, uses
                 ' index 0.
-                i = IIf(atData(nInst).nDirection = enuSignalSign.Bull, 1, 0)
+                i = IIf(atData(nInst).nDirection = enuSignalSign.enuLong, 1, 0)
 
                 ' The lowest low and highest high over the pattern's records set the rectangle's
                 ' vertical extent.
@@ -398,7 +406,7 @@ Public Class CPatternCandleMES
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
             ' Index 1 is used for bullish results and index 0 for all others. Here it also selects
             ' the line style and width.
-            i = IIf(tResult.nDirection = enuSignalSign.Bull, 1, 0)
+            i = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
 
             ' The rectangle spans the requested nStartRec to nEndRec, not the bounds stored in
             ' tResult.

@@ -11,6 +11,14 @@ Imports ZenveLor.modOTError
 Public Class CPatternCandlePL
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Piercing Lines", "PL", "Piercing lines (bullish) and dark cloud cover (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Dim sSourceInfo As String = String.Empty
@@ -130,7 +138,7 @@ Public Class CPatternCandlePL
             ' The cast needs oDP to be a COTDPBase; any other CNSDPBase throws
             ' InvalidCastException here.
             Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
-            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.ctPointAndFigure, enuTerm.edtDaily, anParams)
+            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, anParams)
 
             '  You can use a custom calculation "as is" or modify it to your specification
             '  by setting CustomizePointAndFigureData = Ture in the range calculations for the
@@ -288,7 +296,7 @@ Public Class CPatternCandlePL
 
             ' Same cast and calculation request as in FindPatterns.
             Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
-            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.ctPointAndFigure, enuTerm.edtDaily, anParams)
+            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, anParams)
 
             '  You can use a custom calculation "as is" or modify it to your specification
             '  by setting CustomizePointAndFigureData = Ture in the range calculations for the
@@ -447,7 +455,7 @@ Public Class CPatternCandlePL
 
                 ' Bullish maps to colour index 1 and every other direction uses index 0, so
                 ' manLineColor needs at least two entries.
-                Dim nLineStyleDirection As Integer = CInt(IIf(atAllPatternResults(nPatternResult).nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0))
+                Dim nLineStyleDirection As Integer = CInt(IIf(atAllPatternResults(nPatternResult).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
 
                 ' Just for a sample
                 Dim dUpper As Single
@@ -490,7 +498,7 @@ Public Class CPatternCandlePL
             '  Dim any variables required
             '****************************************************************
 
-            Dim nLineStyleDirection As Integer = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0))
+            Dim nLineStyleDirection As Integer = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
 
             ' Just for a sample
             Dim dUpper As Single

@@ -18,6 +18,14 @@ Imports ZenveLor.CSignalsBase
 Public Class CPatternCandleSSS
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Stick Sandwich", "SSS", "Stick sandwich (bullish) and side-by-side white lines (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 
     '=====================================================
 
@@ -186,8 +194,8 @@ End Try
 
         oDPLocal = CType(oDP, COTDPBase)
         With oDPLocal
-            oCalcPNFBox = .GetDPCalculation(enuDPCalculationType.enuDP_PointAndFigureCalculation, _
-                                           CalculateAllAvailableData, oCalcParams)
+            oCalcPNFBox = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, _
+                                           enuTerm.enuTermShort, oCalcParams)
         End With
 
         ' Fills the column and box arrays and their counts by reference. Everything below depends
@@ -316,8 +324,8 @@ End Try
 
         oDPLocal = CType(oDP, COTDPBase)
         With oDPLocal
-            oCalcPNFBox = .GetDPCalculation(enuDPCalculationType.enuDP_PointAndFigureCalculation, _
-                                           CalculateAllAvailableData, oCalcParams)
+            oCalcPNFBox = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, _
+                                           enuTerm.enuTermShort, oCalcParams)
         End With
 
         oCalcPNFBox.PointAndFigureData(atCurrColumns, nNumColumns, atCurrBoxes, nNumBoxes, aCurrBoxes)
@@ -426,7 +434,7 @@ End Try
             With nPatterns(i)
                 ' Positive signals map to index 1 and every other sign maps to 0. Only the colour
                 ' follows direction here; style and width always come from slot 0.
-                nDirection = CInt(IIf(.nDirection = enuSignalSign.oDPLtd_SignalSign_Positive, 1, 0))
+                nDirection = CInt(IIf(.nDirection = enuSignalSign.enuLong, 1, 0))
                 ' Fills fLow and fHigh with the price extremes over the pattern's records, so the
                 ' rectangle encloses the whole formation.
                 GetExtremes(oDP, .nStartRec, .nEndRec, fLow, fHigh, nExtremeLow, nExtremeHigh)
@@ -476,7 +484,7 @@ End Try
 
         ' IIf evaluates both branches and returns Object, hence the CInt. manLineColor,
         ' manLineStyle and manLineWidth each need an entry at index 1.
-        nDirection = CInt(IIf(tResult.nDirection = enuSignalSign.oDPLtd_SignalSign_Positive, 1, 0))
+        nDirection = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0))
 
         GetExtremes(oDP, nStartRec, nEndRec, fLow, fHigh, nExtremeLow, nExtremeHigh)
         ' Unlike PlotAllPatterns, style and width follow direction here as well as colour.

@@ -13,6 +13,14 @@ Imports ZenveLor
 Public Class CPatternCandleTAS
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Tasuki", "TAS", "Bullish and bearish tasuki gaps. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 #Region "Exec Functions"
     '=========================================================================
     ' Checks parameters for consistency
@@ -141,7 +149,7 @@ Public Class CPatternCandleTAS
             oOTDP = CType(oDP, COTDPBase)
             ' The settings array is {2, first parameter, second parameter truncated to an integer,
             ' bar count}. The call fills the columns, boxes and price matrix with their counts.
-            oOTDP.GetDPCalculation(ZenveLor.enuDPCalculationType.dptCalcPointAndFigureData, ZenveLor.enuTerm.tPrimary, New Single() {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}).PointAndFigureData(atColumn, nNumColumns, atBox, nNumBoxes, aafPriceMatrix)
+            oOTDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermShort, New Single() {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}).PointAndFigureData(atColumn, nNumColumns, atBox, nNumBoxes, aafPriceMatrix)
             ' With And, this exits only when both counts are zero. If either count is nonzero, the
             ' search goes on.
             If nNumColumns = 0 And nNumBoxes = 0 Then
@@ -220,7 +228,7 @@ Public Class CPatternCandleTAS
             oOTDP = CType(oDP, COTDPBase)
             ' The settings are the same as in FindPatterns. The scan below covers the whole record
             ' range rather than a requested slice.
-            oOTDP.GetDPCalculation(ZenveLor.enuDPCalculationType.dptCalcPointAndFigureData, ZenveLor.enuTerm.tPrimary, New Single() {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}).PointAndFigureData(atColumn, nNumColumns, atBox, nNumBoxes, aafPriceMatrix)
+            oOTDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermShort, New Single() {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}).PointAndFigureData(atColumn, nNumColumns, atBox, nNumBoxes, aafPriceMatrix)
             ' The rule matches FindPatterns: this exits only when both counts are zero.
             If nNumColumns = 0 And nNumBoxes = 0 Then
                 FindAllPatterns = Nothing
@@ -300,7 +308,7 @@ Public Class CPatternCandleTAS
             For i = 0 To tPattern.Length - 1
                 ' Index 1 is for positive signals and 0 for everything else. manLineColor,
                 ' manLineStyle and manLineWidth therefore each need at least two entries.
-                nDirection = IIf(tPattern(i).nDirection = CPatternBase.enuSignalSign.sigPos, 1, 0)
+                nDirection = IIf(tPattern(i).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
                 ' This fills fLow and fHigh with the price range over the pattern's bars, so the
                 ' rectangle covers every bar in it.
                 GetExtremes(oDP, tPattern(i).nStartRec, tPattern(i).nEndRec, fLow, fHigh, nEndLowRec, nEndHighRec)
@@ -336,7 +344,7 @@ Public Class CPatternCandleTAS
             ' -----------------------------------------------------------
             ' Plot the pattern from tResult
             ' -----------------------------------------------------------
-            nDirection = IIf(tResult.nDirection = CPatternBase.enuSignalSign.sigPos, 1, 0)
+            nDirection = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
             ' The rectangle spans the nStartRec and nEndRec arguments. tResult only picks the
             ' direction.
             GetExtremes(oDP, nStartRec, nEndRec, fLow, fHigh, nEndLowRec, nEndHighRec)

@@ -9,6 +9,14 @@ Imports ZenveLor
 Public Class CPatternCandleTI
   Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Three Inside", "TI", "Three inside up (bullish) and three inside down (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
   ''' <summary>
   ''' This routine should only return a True result if the specified parameters are appropriate
   ''' for the pattern. For example, if the number of parameters is correct and the parameter
@@ -129,7 +137,7 @@ Public Class CPatternCandleTI
       ' the even neighbour, so 2.5 becomes 2 and 3.5 becomes 4.
       Dim daParamForPnF() As Single = New Single(3) {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}
       Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
-      Dim oPnFCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.LongTerm, daParamForPnF)
+      Dim oPnFCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, daParamForPnF)
       Dim aVolume()() As Single
       Dim aPnFColumns() As CPNFColumn
       Dim abPnFBox() As CPNFBox
@@ -225,7 +233,7 @@ Public Class CPatternCandleTI
       ' reading for the same parameters.
       Dim daParamForPnF() As Single = New Single(3) {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}
       Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
-      Dim oPnFCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.LongTerm, daParamForPnF)
+      Dim oPnFCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, daParamForPnF)
       Dim aVolume()() As Single
       Dim aPnFColumns() As CPNFColumn
       Dim abPnFBox() As CPNFBox
@@ -332,7 +340,7 @@ Public Class CPatternCandleTI
         With trPatterns(nPattern)
           ' IIf returns an Object, and it is converted here to 1 for Buy and 0 for every other
           ' direction. That number is the index into manLineColor.
-          nTrend = IIf(.nDirection = enuSignalSign.Buy, 1, 0)
+          nTrend = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
           ' The rectangle's top and bottom are the prices GetExtremes returns for the pattern's
           ' start through end records. The low and high record numbers are not used.
           GetExtremes(oDP, .nStartRec, .nEndRec, nLowPrice, nHighPrice, nLowRecord, nHighRecord)
@@ -374,7 +382,7 @@ Public Class CPatternCandleTI
 
       If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return
 
-      nTrend = IIf(tResult.nDirection = enuSignalSign.Buy, 1, 0)
+      nTrend = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
       GetExtremes(oDP, nStartRec, nEndRec, nLowPrice, nHighPrice, nLowRecord, nHighRecord)
       ' The range comes from the nStartRec and nEndRec arguments, not from tResult. Colour, style
       ' and width are all picked by nTrend.

@@ -8,6 +8,14 @@ Imports ZenveLor
 Public Class CPatternCandleTM
 	Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Three Methods", "TM", "Rising and falling three methods. Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		Const sPROC As String = "CPatternCandleTM.ValidParameters"
 		Dim sERROR_RET As String = String.Empty
@@ -118,7 +126,7 @@ Public Class CPatternCandleTM
 			' which rounds to nearest with ties to even (2.5 gives 2, 3.5 gives 4), and is then
 			' stored as Single again. FindAllPatterns builds this array the same way, so change
 			' both together.
-			Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.FORMATION__PnF_CHART, enuTerm.TERM__MAIN, afParams)
+			Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
 			Dim aptBoxes() As CPNFBox, aptColumn() As CPNFColumn
 			Dim atPnF_ChartReversal_Value()() As Single
 			Dim nNumColumns As Integer = 0, nNumBoxes As Integer = 0
@@ -211,7 +219,7 @@ Public Class CPatternCandleTM
 			'***************************************************************************************************************
 			Dim afParams() As Single = {2, mafParamValue(0), CType(mafParamValue(1), Integer), mnNumBarsToRun} 'afParams(1) - wave factor (for swing, wave trends, etc.) is always 2; afParams(2) - agression
 			Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
-			Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.FORMATION__PnF_CHART, enuTerm.TERM__MAIN, afParams)
+			Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
 			Dim aptBoxes() As CPNFBox, aptColumn() As CPNFColumn
 			Dim atPnF_ChartReversal_Value()() As Single
 			Dim nNumColumns As Integer = 0, nNumBoxes As Integer = 0
@@ -293,7 +301,7 @@ Public Class CPatternCandleTM
 
 				Dim tPattern As TypePatternData = atPatternData(nPatternIndex)
 				' Bullish selects entry 1; bearish or any other sign selects entry 0.
-				Dim nDirectionIndex As Integer = IIf(tPattern.nDirection = CPatternBase.enuSignalSign.BullishSign, 1, 0)
+				Dim nDirectionIndex As Integer = IIf(tPattern.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
 
 				Dim nLow As Single, nHigh As Single, nLowestRec As Integer, nHighestRec As Integer
 				' The rectangle is sized to the highest high and lowest low between the pattern's
@@ -323,7 +331,7 @@ Public Class CPatternCandleTM
 			' Nothing is drawn for a missing or empty data series.
 			If (oDP Is Nothing) OrElse (oDP.NumRec = 0) Then Exit Sub
 
-			Dim nDirectionIndex As Integer = IIf(tResult.nDirection = CPatternBase.enuSignalSign.BullishSign, 1, 0)
+			Dim nDirectionIndex As Integer = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
 
 			Dim nLow As Single, nHigh As Single, nLowestRec As Integer, nHighestRec As Integer
 			' The rectangle spans the record range passed in, not the range stored in tResult.

@@ -9,6 +9,14 @@ Imports ZenveLor.CPatternBase
 Public Class CPatternCandleTO
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Three Outside", "TO", "Three outside up (bullish) and three outside down (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 
     ''' <summary>
     ''' Both parameters must be above zero; zero or a negative value fails. And evaluates both
@@ -134,7 +142,7 @@ Public Class CPatternCandleTO
             ' This narrows the CNSDPBase to a COTDPBase. It fails at run time if oDP is not a
             ' COTDPBase.
             oDP2 = oDP
-            oCalc = oDP2.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Short, afParams)
+            oCalc = oDP2.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
             oCalc.PointAndFigureData(aPnFCols, nColCount, aPnFBoxes, nBoxCount, aasPatternStarts)
 
             'if there are no data then exit from the function
@@ -227,7 +235,7 @@ Public Class CPatternCandleTO
             afParams(2) = CInt(mafParamValue(1))
             afParams(3) = mnNumBarsToRun
             oDP2 = oDP
-            oCalc = oDP2.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Short, afParams)
+            oCalc = oDP2.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
             oCalc.PointAndFigureData(aPnFCols, nColCount, aPnFBoxes, nBoxCount, aasPatternStarts)
 
             'if there are no data then exit from the function
@@ -299,7 +307,7 @@ Public Class CPatternCandleTO
 
                 ' Index 1 is used for bullish and 0 for everything else. Here only the colour
                 ' follows the direction, and style and width always use entry 0.
-                nSignal = IIf(atAllPatterns(i).nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
+                nSignal = IIf(atAllPatterns(i).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
 
                 'get the extremes
                 GetExtremes(oDP, atAllPatterns(i).nStartRec, atAllPatterns(i).nEndRec, sngMax, sngMin, nMaxPos, nMinPos)
@@ -333,7 +341,7 @@ Public Class CPatternCandleTO
 
             ' Colour, style and width all follow the direction here, so each of those arrays needs
             ' entries 0 and 1.
-            nSignal = IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
+            nSignal = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
 
             'get the extremes
             GetExtremes(oDP, nStartRec, nEndRec, sngMax, sngMin, nMaxPos, nMinPos)

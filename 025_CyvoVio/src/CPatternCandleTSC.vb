@@ -8,6 +8,14 @@ Imports ZenveLor
 ''' </summary>
 Public Class CPatternCandleTSC : Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Three Soldiers and Crows", "TSC", "Three white soldiers (bullish) and three black crows (bearish). Bars are tested against the direction of a point-and-figure chart of the given box size and reversal.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(2, New String() {"Box Size", "Reversal"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {1, 3})
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     ''' <summary>
     ''' Both parameters must be strictly above zero; zero or negative in either fails. If a caught
     ''' exception occurs, the result is left at its default of False.
@@ -95,7 +103,7 @@ Public Class CPatternCandleTSC : Inherits CPatternBase
             ' Option Strict Off allows this implicit narrowing; it throws if oDP is not a
             ' COTDPBase.
             Dim oOTDP As COTDPBase = oDP
-            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.ctPointnFigureCalculation, enuTerm.ctLong, afFilterParams)
+            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, afFilterParams)
             Dim oPNFColumns() As CPNFColumn, oPNFBoxes() As CPNFBox, aafPnFValues()() As Single
             Dim aeDirections() As enuDirection, anPnFColumns() As Integer, anPnFBars() As Integer
             Dim adtPatternData() As CPatternBase.TypePatternData, atPatternData() As CPatternBase.TypePatternResult
@@ -165,7 +173,7 @@ Public Class CPatternCandleTSC : Inherits CPatternBase
             Dim k As Integer, nNumPnFBoxes As Integer, nNumPnFColumns As Integer
             Dim afFilterParams() As Single = {2, mafParamValue(0), CInt(mafParamValue(1)), mnNumBarsToRun}
             Dim oOTDP As COTDPBase = oDP
-            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.ctPointnFigureCalculation, enuTerm.ctLong, afFilterParams)
+            Dim oCalc As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, afFilterParams)
             Dim oPNFColumns() As CPNFColumn, oPNFBoxes() As CPNFBox, aafPnFValues()() As Single
             Dim aeDirections() As enuDirection, anPnFColumns() As Integer, anPnFBars() As Integer
             Dim adtPatternData() As CPatternBase.TypePatternData, atPatternData() As CPatternBase.TypePatternResult
@@ -238,7 +246,7 @@ Public Class CPatternCandleTSC : Inherits CPatternBase
             For i = 0 To tFindAllPatterns.Length - 1
                 ' Bull maps to 1 and every other sign maps to 0, so manLineColor needs at least
                 ' two entries.
-                nDirection = IIf(tFindAllPatterns(i).nDirection = CPatternBase.enuSignalSign.Bull, 1, 0)
+                nDirection = IIf(tFindAllPatterns(i).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
                 ' GetExtremes writes the maximum before the minimum, while PlotPriceEngulfRect
                 ' takes the minimum first; keep that order when editing.
                 GetExtremes(oDP, tFindAllPatterns(i).nStartRec, tFindAllPatterns(i).nEndRec, sngMaxY, sngMinY, nTmp1, nTmp2)
@@ -262,7 +270,7 @@ Public Class CPatternCandleTSC : Inherits CPatternBase
                 Exit Sub
             End If
 
-            nDirection = IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bull, 1, 0)
+            nDirection = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
             GetExtremes(oDP, nStartRec, nEndRec, sngMaxY, sngMinY, nTmp1, nTmp2)
             ' Here colour, style and width all follow direction, so all three arrays need index 1.
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, sngMinY, sngMaxY, manLineColor(nDirection), manLineStyle(nDirection), manLineWidth(nDirection))

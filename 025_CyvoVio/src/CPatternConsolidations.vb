@@ -4,6 +4,17 @@ Imports System.Runtime.InteropServices
 Public Class CPatternConsolidations
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Consolidations", "CON", "Consolidations after a lead-in move: a pair of trend lines around a narrowing or level range, formed when one line breaks and expired when both do.")
+        InitializeDisplaySettings(3, New String() {"Low Line", "High Line", "Anchor Line"})
+        InitializeParameters(35, New String() {"Pivot Terms", "Break Type", "Display Target", "Minimum Points", "Minimum Lead-in Height", "Maximum Lead-in Height", "Minimum Lead-in Width", "Maximum Lead-in Width", "Minimum Left Consolidation Height", "Maximum Left Consolidation Height", "Minimum Right Consolidation Height", "Maximum Right Consolidation Height", "Minimum Consolidation Width", "Maximum Consolidation Width", "Line Fit R2", "Maximum Break Distance Factor", "Maximum Centerline Variance", "Maximum Centerline Slope", "Maximum Upper Line Slope", "Maximum Lower Line Slope", "Minimum Aspect Ratio", "Maximum Aspect Ratio", "Horizontal Target Factor", "Minimum Lead-in Ratio", "Maximum Lead-in Ratio", "Maximum Lead-in Retracement", "Maximum Pattern Retrace Factor", "Maximum Opposite Extension", "Minimum Pattern Length", "Maximum Pattern Length", "Centerline Allowance", "Anchor To EB Factor", "Patterns", "Minimum Width Ratio", "Maximum Width Ratio"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreak, 1, 2, 0, 100, 3, 250, 0, 1000, 0, 1000, 3, 250, 0.9, 1, 1, 1000, 1000, 1000, 0, 1000, 0.5, 0, 1000, 100, 1, 1, 10, 500, 0.5, 1, modCommonPattern.enuPatterns.enuPatternsFormedAndFormingOnly, 0, 1000})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(17, New String() {"Pivot Term", "Break Type", "Number of Pivots", "Lead-in Height", "Lead-in Width", "Left Consolidation Height", "Right Consolidation Height", "Consolidation Width", "Pattern Length", "Centerline Slope", "Upper Line Slope", "Lower Line Slope", "Aspect Ratio", "Lead-in Retracement", "Lead-in Ratio", "Centerline Variance", "Width Ratio"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 #Region "Module Data and Objects"
     ''' <summary>
     ''' The members index mafParamValue, so their order and values must stay fixed. enuNumParameters
@@ -260,7 +271,7 @@ Public Class CPatternConsolidations
                 oRetBlob.oEBTL.IndexFirstData = oRetBlob.nEB
                 ' Only complete patterns get a break line. It is the line on the side given by the
                 ' pattern direction, breaking at the decoded end bar.
-                If nPatternType = CPatternBase.enuPatternType.Complete Then
+                If nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                     oRetBlob.oBreakTL = oRetBlob.oTLs(CTrendline.SignToData(nPatternDir))
                     oRetBlob.oBreakTL.FoundBreak = True
                     oRetBlob.oBreakTL.IndexBreakBounce = nEndRec2
@@ -413,7 +424,7 @@ Public Class CPatternConsolidations
 
         ' Complete patterns use the break line's data selection as the line style. Everything else
         ' uses style 2.
-        If nType = CPatternBase.enuPatternType.Complete Then
+        If nType = CPatternBase.enuPatternType.enuPatternFormed Then
             eLineStyle = oBlob.oBreakTL.DataSelection
         Else
             eLineStyle = 2
@@ -421,10 +432,10 @@ Public Class CPatternConsolidations
 
         ' The lines are taken by index, low then high, whatever their roles.
         oLineEB = oBlob.oTLs(0)
-        oLines.AddNewLine(oLineEB.IndexFirstData, CSng(oLineEB(oLineEB.IndexFirstData)), oLineEB.IndexLastData, CSng(oLineEB(oLineEB.IndexLastData)), eLineStyle, enuBoxStyle.Partial, oDP)
+        oLines.AddNewLine(oLineEB.IndexFirstData, CSng(oLineEB(oLineEB.IndexFirstData)), oLineEB.IndexLastData, CSng(oLineEB(oLineEB.IndexLastData)), eLineStyle, enuBoxStyle.enuBoxStyleNone, oDP)
         oLineEB = Nothing
         oLineRMP = oBlob.oTLs(1)
-        oLines.AddNewLine(oLineRMP.IndexFirstData, CSng(oLineRMP(oLineRMP.IndexFirstData)), oLineRMP.IndexLastData, CSng(oLineRMP(oLineRMP.IndexLastData)), eLineStyle, enuBoxStyle.Partial, oDP)
+        oLines.AddNewLine(oLineRMP.IndexFirstData, CSng(oLineRMP(oLineRMP.IndexFirstData)), oLineRMP.IndexLastData, CSng(oLineRMP(oLineRMP.IndexLastData)), eLineStyle, enuBoxStyle.enuBoxStyleNone, oDP)
         oLineRMP = Nothing
 
         ' Decoded blobs have no midline, so one is fitted to closes from nLI up to the bar before
@@ -442,7 +453,7 @@ Public Class CPatternConsolidations
         End If
         oLineLI = oBlob.oMidLine
         oLines.AddNewLine(oLineLI.IndexFirstData, CSng(oLineLI(oLineLI.IndexFirstData)), oLineLI.IndexLastData, CSng(oLineLI(oLineLI.IndexLastData)), _
-                                2, enuBoxStyle.Partial, oDP)
+                                2, enuBoxStyle.enuBoxStyleNone, oDP)
         oLineLI = Nothing
 
         x = nStartRec
@@ -450,9 +461,9 @@ Public Class CPatternConsolidations
         fLITarget = CSng(oBlob.oMidLine(nRMP))
         fEBPrice = aafHLC(CTrendline.ReverseData(oBlob.nLIDataSelection))(x)
         fRMPPrice = aafHLC(oBlob.nLIDataSelection)(oBlob.nLI)
-        oLines.AddNewLine(x, fLITarget, nRMP, fLITarget, 2, enuBoxStyle.Partial, oDP)
-        oLines.AddNewLine(x, fEBPrice, x, fLITarget, 2, enuBoxStyle.Partial, oDP)
-        oLines.AddNewLine(oBlob.nLI, fLITarget, oBlob.nLI, fRMPPrice, 2, enuBoxStyle.Partial, oDP)
+        oLines.AddNewLine(x, fLITarget, nRMP, fLITarget, 2, enuBoxStyle.enuBoxStyleNone, oDP)
+        oLines.AddNewLine(x, fEBPrice, x, fLITarget, 2, enuBoxStyle.enuBoxStyleNone, oDP)
+        oLines.AddNewLine(oBlob.nLI, fLITarget, oBlob.nLI, fRMPPrice, 2, enuBoxStyle.enuBoxStyleNone, oDP)
         ' The target bar mirrors the start across the midline's midpoint. For example, x = 100 and
         ' nRMP = 160 give 220.
         nTarget = nRMP + (nRMP - x)
@@ -466,9 +477,9 @@ Public Class CPatternConsolidations
             Else
                 fHTarget = fLITarget - (fLITarget - fEBPrice) / 2
             End If
-            oLines.AddNewLine(nRMP, fLITarget, nTarget, fLITarget, 2, enuBoxStyle.Partial, oDP)
-            oLines.AddNewLine(nTarget, fLITarget, nTarget, fHTarget, 2, enuBoxStyle.Partial, oDP)
-            oLines.AddNewLine(nTarget - 2, fHTarget, Math.Min(nTarget + 2, oDP.NumRec - 1), fHTarget, 2, enuBoxStyle.Partial, oDP)
+            oLines.AddNewLine(nRMP, fLITarget, nTarget, fLITarget, 2, enuBoxStyle.enuBoxStyleNone, oDP)
+            oLines.AddNewLine(nTarget, fLITarget, nTarget, fHTarget, 2, enuBoxStyle.enuBoxStyleNone, oDP)
+            oLines.AddNewLine(nTarget - 2, fHTarget, Math.Min(nTarget + 2, oDP.NumRec - 1), fHTarget, 2, enuBoxStyle.enuBoxStyleNone, oDP)
         End If
     End Sub
 
@@ -630,7 +641,7 @@ Public Class CPatternConsolidations
         oTLData.InitAverageTrueRange(14, oIndicatorLib)
 
         oSTPData = New CTrendline.structData(oDP.ArrLow(), oDP.ArrHigh(), oDP.ArrClose, oDP, False)
-        oSTPData.InitPivotPoints(enuTerm.Immediate, oIndicatorLib)
+        oSTPData.InitPivotPoints(enuTerm.enuTermShort, oIndicatorLib)
         oSTPData.InitAverageTrueRange(14, oIndicatorLib)
 
         ' When rebuilding reports True, the rebuilt lists are dropped and the search starts from
@@ -644,8 +655,8 @@ Public Class CPatternConsolidations
         ' mnPivotTerm is a bit mask: bit 1 selects Immediate and each higher bit selects the next
         ' term up to Major. For example, a value of 5 runs the first and third terms.
         nBits = 1
-        eTerm = enuTerm.Immediate
-        While eTerm <= enuTerm.Major
+        eTerm = enuTerm.enuTermShort
+        While eTerm <= enuTerm.enuTermLong
             If (mnPivotTerm And nBits) Then
                 oTLData.InitPivotPoints(eTerm, oIndicatorLib)
                 PatternConsolidations(nStartRec, nEndRec, oTLData, oSTPData, slPatternData, slFormingData)
@@ -795,7 +806,7 @@ Public Class CPatternConsolidations
             oBlob.oBreakTL = IIf(oTL1.FoundBreak, oTL1, oTL2)
             oBlob.oTLs(CTrendline.ReverseData(oBlob.oBreakTL.DataSelection)).IndexLastData = oBlob.oBreakTL.IndexLastData
 
-            tPattern.tKey.nType = CPatternBase.enuPatternType.Complete
+            tPattern.tKey.nType = CPatternBase.enuPatternType.enuPatternFormed
             tPattern.tKey.nEndRec = tPattern.nFormRec
 
             If PerformFinalTests(False, oTLData, tPattern, slPatternData) Then Call DumpPattern(tPattern, oTLData, slPatternData)
@@ -986,24 +997,24 @@ Public Class CPatternConsolidations
                 oEBTL.ExtendToBreak(CTrendline.enuExtendConstraint.FitTheBreak, CTrendline.enuExtendStop.StopAtBreakOrBounce, oTLData)
                 bEBDone = False
             End If
-            If oEBTL.Type = CPatternBase.enuPatternType.Expired AndAlso oLITL.Type = CPatternBase.enuPatternType.Expired Then
+            If oEBTL.Type = CPatternBase.enuPatternType.enuPatternExpired AndAlso oLITL.Type = CPatternBase.enuPatternType.enuPatternExpired Then
                 ExpirePattern(oEBTL.IndexLastSearchBar, tPattern, oTLData, slPatternData)
                 Exit Sub
             End If
             ' The line whose event comes first is handled first. On a tie, the high line goes
             ' first only if it has completed.
-            If oLITL.IndexBreakBounce < oEBTL.IndexBreakBounce OrElse (oLITL.IndexBreakBounce = oEBTL.IndexBreakBounce AndAlso oLITL.Type = CPatternBase.enuPatternType.Complete) Then
+            If oLITL.IndexBreakBounce < oEBTL.IndexBreakBounce OrElse (oLITL.IndexBreakBounce = oEBTL.IndexBreakBounce AndAlso oLITL.Type = CPatternBase.enuPatternType.enuPatternFormed) Then
                 bLIDone = DoTrendlineEvent(oLITL, oEBTL, tPattern, oTLData, slPatternData)
                 ' If this line stopped searching short of the other and has not completed, it is
                 ' extended again before the other line's event is handled.
-                If oLITL.IndexLastSearchBar < oEBTL.IndexLastSearchBar AndAlso oLITL.Type <> CPatternBase.enuPatternType.Complete Then
+                If oLITL.IndexLastSearchBar < oEBTL.IndexLastSearchBar AndAlso oLITL.Type <> CPatternBase.enuPatternType.enuPatternFormed Then
                     bLIDone = True
                 ElseIf oLITL.FoundBreak = False And bLIDone = False Then
                     bEBDone = DoTrendlineEvent(oEBTL, oLITL, tPattern, oTLData, slPatternData)
                 End If
-            ElseIf oEBTL.Type <> CPatternBase.enuPatternType.Forming Then
+            ElseIf oEBTL.Type <> CPatternBase.enuPatternType.enuPatternForming Then
                 bEBDone = DoTrendlineEvent(oEBTL, oLITL, tPattern, oTLData, slPatternData)
-                If oEBTL.IndexLastSearchBar < oLITL.IndexLastSearchBar AndAlso oEBTL.Type <> CPatternBase.enuPatternType.Complete Then
+                If oEBTL.IndexLastSearchBar < oLITL.IndexLastSearchBar AndAlso oEBTL.Type <> CPatternBase.enuPatternType.enuPatternFormed Then
                     bEBDone = True
                 ElseIf oEBTL.FoundBreak = False And bEBDone = False Then
                     bLIDone = DoTrendlineEvent(oLITL, oEBTL, tPattern, oTLData, slPatternData)
@@ -1018,19 +1029,19 @@ Public Class CPatternConsolidations
         ' When the pattern completed, the anchor is recomputed with the break line's last bar as
         ' the right edge. A change of anchor means the earlier versions must be expired bar by
         ' bar.
-        If oBlob.oBreakTL IsNot Nothing And (oEBTL.Type = CPatternBase.enuPatternType.Complete OrElse oLITL.Type = CPatternBase.enuPatternType.Complete) Then
+        If oBlob.oBreakTL IsNot Nothing And (oEBTL.Type = CPatternBase.enuPatternType.enuPatternFormed OrElse oLITL.Type = CPatternBase.enuPatternType.enuPatternFormed) Then
             oBlob.nAnchor = GetAnchors(oBlob.nLI, oBlob.nEB, oBlob.oBreakTL.IndexLastData, oBlob.oEBTL, oBlob.oLITL, oBlob.oBreakTL, oBlob.oTLs, oTLData, tPattern)
             If tPattern.tKey.nStartRec <> oBlob.nAnchor Then
                 FindExpiredAnchors(tPattern, oBlob.nLI, oBlob.nEB, oBlob.oBreakTL.IndexLastData, oBlob.oEBTL, oBlob.oLITL, oBlob.oBreakTL, oBlob.oTLs, oTLData, slPatternData)
                 If oBlob.nAnchor = -1 Then Exit Sub
                 tPattern.tKey.nStartRec = oBlob.nAnchor
             End If
-            tPattern.tKey.nType = CPatternBase.enuPatternType.Complete
+            tPattern.tKey.nType = CPatternBase.enuPatternType.enuPatternFormed
         Else
             ' A still-forming pattern runs to the last record, and its anchor is measured against
             ' that record.
             tPattern.tKey.nEndRec = oTLData.NumRec - 1
-            tPattern.tKey.nType = CPatternBase.enuPatternType.Forming
+            tPattern.tKey.nType = CPatternBase.enuPatternType.enuPatternForming
             oBlob.nAnchor = GetAnchors(oBlob.nLI, oBlob.nEB, oTLData.NumRec - 1, oBlob.oEBTL, oBlob.oLITL, oBlob.oLITL, oBlob.oTLs, oTLData, tPattern)
             If tPattern.tKey.nStartRec <> oBlob.nAnchor Then
                 FindExpiredAnchors(tPattern, oBlob.nLI, oBlob.nEB, oTLData.NumRec - 1, oBlob.oEBTL, oBlob.oLITL, oBlob.oLITL, oBlob.oTLs, oTLData, slPatternData)
@@ -1059,7 +1070,7 @@ Public Class CPatternConsolidations
 
         oLITL = oBlob.oTLs(1)
         oEBTL = oBlob.oTLs(0)
-        If tPattern.tKey.nType <> CPatternBase.enuPatternType.Complete Then Return True
+        If tPattern.tKey.nType <> CPatternBase.enuPatternType.enuPatternFormed Then Return True
 
         nCompleteDuration = XDist(oBlob.nAnchor, oBlob.nLI)
         ' The break must come at least (1 - HorzTargetFactor) of the lead-in span after nLI. For
@@ -1219,7 +1230,7 @@ Public Class CPatternConsolidations
         Dim sAngle As String, asDS() As String = {"C", "R"}
         Dim oBlob As CBlob = tPattern.oBlob
 
-        If tPattern.tKey.nType = CPatternBase.enuPatternType.Complete Then
+        If tPattern.tKey.nType = CPatternBase.enuPatternType.enuPatternFormed Then
             ' XOR is 0 when the break is on the LI side and 1 otherwise. This picks the code
             ' letter and the stored break type. Forming patterns get -1.
             sAngle = asDS(oBlob.nLIDataSelection Xor oBlob.oBreakTL.DataSelection)
@@ -1253,7 +1264,7 @@ Public Class CPatternConsolidations
         Dim fCross As Single
         Dim oBlob As CBlob = tPattern.oBlob
 
-        If tPattern.tKey.nType <> CPatternBase.enuPatternType.Complete Then Return "X"
+        If tPattern.tKey.nType <> CPatternBase.enuPatternType.enuPatternFormed Then Return "X"
         i1 = LineSlopeAsIntegerDescriptor(oBlob.oTLs(1).CoefB, sAngle1)
         i2 = LineSlopeAsIntegerDescriptor(oBlob.oTLs(0).CoefB, sAngle2)
         LineSlopeAsIntegerDescriptor(oBlob.oMidLine.CoefB, sAngle)
@@ -1358,7 +1369,7 @@ Public Class CPatternConsolidations
             tPattern.oBlob = CBlob.DecodeBlob(atResults(i).anBlobData, tPattern.tKey.nStartRec, tPattern.tKey.nEndRec, tPattern.nFormRec, mfLSFitR2, mnMinPoints, atResults(i).nType, atResults(i).nDirection, oData.oDP)
             If tPattern.oBlob IsNot Nothing Then
                 RebuildPatterns = RebuildPatterns Or CType(tPattern.oBlob, CBlob).bHasError
-                If tPattern.tKey.nType = enuPatternType.Forming Then
+                If tPattern.tKey.nType = enuPatternType.enuPatternForming Then
                     ' SortedList.Add throws on a duplicate key, so repeated results are skipped.
                     If slFormingData.Contains(tPattern.tKey) = False Then
                         slFormingData.Add(tPattern.tKey, tPattern)

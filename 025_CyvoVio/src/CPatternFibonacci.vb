@@ -13,6 +13,17 @@ Imports System.Drawing
 Public Class CPatternFibonacci
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Fibonacci", "FIB", "38, 50 and 62 percent retracements of a point-and-figure column, confirmed by a later close, over box sizes from 0.1 to 2.3.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(10, New String() {"38% Minimum Boxes", "50% Minimum Boxes", "62% Minimum Boxes", "Confirmation Bars", "Minimum Span", "Box Size", "Reversal", "Ratio", "Minimum Length", "Maximum Length"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {3, 4, 5, 5, 3, 0.1, 3, enuRatio.All, 5, 100})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, False, True, True, True, True}
+        InitializeSystemMeasurements(4, New String() {"Ratio", "Length", "Confirmation Bars", "Fibonacci Level"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     ' Fibonnaci pattern parameters
     Public mabParmIsEditable() As Boolean
 
@@ -198,7 +209,7 @@ Public Class CPatternFibonacci
 
                 '-----------------
                 ' Make the call to calculate the required value
-                oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.PointAndFigureAnchorTest, ZenveLor.enuTerm.Intermediate, afvCalcParam)
+                oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermMedium, afvCalcParam)
 
                 ' Fills the column and box arrays along with the CR and CY counts tested
                 ' below.
@@ -233,7 +244,7 @@ Public Class CPatternFibonacci
                     ' This second level of the If...Then is needed to make sure that Nan data doesn't screw up our results!
                     If n >= nColStart Then
                         ' SetGlobals: Set values of Public/Mod level variables
-                        nDir = IIf(atPNFBoxes(n).nDirection = enuDirection.Long, enuSignalSign.Long, enuSignalSign.Short)     'Get the direction of the trendline
+                        nDir = IIf(atPNFBoxes(n).nDirection = enuDirection.enuDirectionUp, enuSignalSign.enuLong, enuSignalSign.enuShort)     'Get the direction of the trendline
                         ' Reached only when n >= nColStart, so n - nColStart, which the ratio
                         ' tests use as an index, is never negative.
                         nCurColNumBoxes = atPNFColumns(atPNFBoxes(n).nColumn - 1).nNumBoxes     ' Number of Boxes in current column
@@ -255,20 +266,20 @@ Public Class CPatternFibonacci
                             If ThreeEights(atPNFBoxes, n, nColStart, nCurColNumBoxes) Then
                                 ' anDummyStartRec(h) comes from PnFToBar and feeds only the
                                 ' time code. The last argument is the same bar as l.
-                                If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.Short, nDir, anDummyStartRec(h), _
+                                If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.enuTermShort, nDir, anDummyStartRec(h), _
                                    atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                     ' The count moves only when AddPattern keeps the pattern.
                                     nPatterns += 1
                                 End If
                             Else
                                 If FourEights(atPNFBoxes, n, nColStart, nCurColNumBoxes) Then
-                                    If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.Intermediate, nDir, anDummyStartRec(h), _
+                                    If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.enuTermMedium, nDir, anDummyStartRec(h), _
                                         atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                         nPatterns += 1
                                     End If
                                 Else
                                     If FiveEights(atPNFBoxes, n, nColStart, nCurColNumBoxes) Then
-                                        If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.Long, nDir, anDummyStartRec(h), _
+                                        If AddPattern(atPatternData, atResults, nPatterns, oDP, l, h, enuTerm.enuTermLong, nDir, anDummyStartRec(h), _
                                             atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                             nPatterns += 1
                                         End If
@@ -351,7 +362,7 @@ Public Class CPatternFibonacci
                 afvCalcParam(1) = mafParamValue(5)
 
                 ' Make the call to calculate the required value
-                oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.PointAndFigureAnchorTest, ZenveLor.enuTerm.Intermediate, afvCalcParam)
+                oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermMedium, afvCalcParam)
 
                 oCalc.PointAndFigureData(atPNFColumns, CR, atPNFBoxes, CY, adPNF)
 
@@ -386,7 +397,7 @@ Public Class CPatternFibonacci
                     If n >= nColStart Then
 
                         ' SetGlobals: Set values of Public/Mod level variables
-                        nDir = IIf(atPNFBoxes(n).nDirection = enuDirection.Long, enuSignalSign.Long, enuSignalSign.Short)     'Get the direction of the trendline
+                        nDir = IIf(atPNFBoxes(n).nDirection = enuDirection.enuDirectionUp, enuSignalSign.enuLong, enuSignalSign.enuShort)     'Get the direction of the trendline
                         ' Reached only when n >= nColStart, so n - nColStart stays a valid
                         ' index for the ratio tests.
                         nCurColNumBoxes = atPNFColumns(atPNFBoxes(n).nColumn - 1).nNumBoxes     ' Number of Boxes in current column
@@ -397,17 +408,17 @@ Public Class CPatternFibonacci
                             ' Nothing is passed for the results, so AddPattern builds result
                             ' entries in a temporary that is discarded and only atPatternData
                             ' comes back. Here nColStart fills the time code's box count.
-                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.Short, nDir, nColStart, _
+                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.enuTermShort, nDir, nColStart, _
                                atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                 nPatterns += 1
                             End If
                         ElseIf FourEights(atPNFBoxes, n, nColStart, nCurColNumBoxes) Then
-                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.Intermediate, nDir, nColStart, _
+                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.enuTermMedium, nDir, nColStart, _
                                 atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                 nPatterns += 1
                             End If
                         ElseIf FiveEights(atPNFBoxes, n, nColStart, nCurColNumBoxes) Then
-                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.Long, nDir, nColStart, _
+                            If AddPattern(atPatternData, Nothing, nPatterns, oDP, l, h, enuTerm.enuTermLong, nDir, nColStart, _
                                 atPNFBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex) Then
                                 nPatterns += 1
                             End If
@@ -467,7 +478,7 @@ Public Class CPatternFibonacci
 
             ' The box size comes from mafParamValue(5) as the last scan left it;
             ' FindAllPatterns below overwrites it again.
-            oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.PointAndFigureAnchorTest, ZenveLor.enuTerm.Intermediate, afvCalcParam)
+            oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermMedium, afvCalcParam)
             oCalc.PointAndFigureData(atPNFColumns, CR, atPNFBoxes, CY, adPNF)
 
             If CR = 0 And CY = 0 Then
@@ -503,7 +514,7 @@ Public Class CPatternFibonacci
             For n As Integer = 0 To UBound(atPatternData)
 
                 ' Color index 1 for long patterns, 0 for short.
-                nDir = IIf(atPatternData(n).nDirection = ZenveLor.CPatternBase.enuSignalSign.Long, 1, 0)
+                nDir = IIf(atPatternData(n).nDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong, 1, 0)
                 ' The rectangle spans the bar before the end record and the end record itself.
                 GetExtremes(oDP, atPatternData(n).nEndRec - 1, atPatternData(n).nEndRec, dBot, dTop, l, h)
                 oPlot.PlotPriceEngulfRect(atPatternData(n).nEndRec - 1, atPatternData(n).nEndRec, dTop, dBot, manLineColor(nDir), manLineStyle(0), manLineWidth(0))
@@ -562,7 +573,7 @@ Public Class CPatternFibonacci
 
             ' STEP TWO
             'Get the PointAndFigure data.  The equivalent of the first line of the PNFTREND subroutine.
-            oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.PointAndFigureAnchorTest, ZenveLor.enuTerm.Intermediate, afvCalcParam)
+            oCalc = DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePointAndFigure, ZenveLor.enuTerm.enuTermMedium, afvCalcParam)
             oCalc.PointAndFigureData(atPNFColumns, CR, atPNFBoxes, CY, adPNF)
 
             If CR = 0 And CY = 0 Then
@@ -575,7 +586,7 @@ Public Class CPatternFibonacci
 
             PnFToBar(aoDummySignals, anDummyStartRec, anTBBreaks, atPNFColumns, atPNFBoxes, nStartRec, nEndRec)
 
-            nDir = IIf(tResult.nDirection = ZenveLor.CPatternBase.enuSignalSign.Long, 1, 0)
+            nDir = IIf(tResult.nDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong, 1, 0)
             ' n only receives an index from GetExtremes and is not used afterward.
             GetExtremes(oDP, nEndRec - 1, nEndRec, dBot, dTop, l, n)
             oPlot.PlotPriceEngulfRect(nEndRec - 1, nEndRec, dTop, dBot, manLineColor(nDir), manLineStyle(0), manLineWidth(0))
@@ -619,16 +630,16 @@ Public Class CPatternFibonacci
         atPatternData(nNumPatterns).sPatternCode = "F"
 
         Select Case nTerm
-            Case enuTerm.Short
+            Case enuTerm.enuTermShort
                 atPatternData(nNumPatterns).sPatternCode &= "S"
                 ' Measurement 0 codes the ratio as 0, 1 or 2 for 38, 50 or 62 percent.
                 ' CalculateSystemMeasurements uses 1, 2 and 3 for the same letters.
                 atResults(nNumPatterns).afMeasurements(0) = 0
 
-            Case enuTerm.Intermediate
+            Case enuTerm.enuTermMedium
                 atPatternData(nNumPatterns).sPatternCode &= "M"
                 atResults(nNumPatterns).afMeasurements(0) = 1
-            Case enuTerm.Long
+            Case enuTerm.enuTermLong
                 atPatternData(nNumPatterns).sPatternCode &= "L"
                 atResults(nNumPatterns).afMeasurements(0) = 2
         End Select
@@ -636,12 +647,12 @@ Public Class CPatternFibonacci
         ' STEP FOUR
         'Confirmation - tell the system that the pattern is confirmed
         Select Case nDirection
-            Case enuSignalSign.Long
+            Case enuSignalSign.enuLong
                 If ConfirmLong(nBrokeRec, oDP, nConfBars, nFirstLevelIndex) Then
                     bFoundConf = True
                     atPatternData(nNumPatterns).nEndRec = nBrokeRec + nConfBars
                 End If
-            Case enuSignalSign.Short
+            Case enuSignalSign.enuShort
                 If ConfirmShort(nBrokeRec, oDP, nConfBars, nFirstLevelIndex) Then
                     bFoundConf = True
                     atPatternData(nNumPatterns).nEndRec = nBrokeRec + nConfBars
@@ -655,11 +666,11 @@ Public Class CPatternFibonacci
         Dim CR As Integer = atPatternData(nNumPatterns).nEndRec - atPatternData(nNumPatterns).nStartRec
         Select Case CR
             Case Is <= 16
-                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.Short
+                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.enuTermShort
             Case Is >= 33
-                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.Long
+                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.enuTermLong
             Case Else
-                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.Intermediate
+                atPatternData(nNumPatterns).nTerm = ZenveLor.enuTerm.enuTermMedium
         End Select
 
         ' Min and Max lengths
@@ -676,7 +687,7 @@ Public Class CPatternFibonacci
         ' nConfBars is followed by the box count capped at 9, so the box count adds a single
         ' digit.
         atPatternData(nNumPatterns).sTimeCode = CStr(nConfBars) & CStr(Min(nNumBoxes, 9))
-        atPatternData(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.PointAndFigure
+        atPatternData(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed
         atResults(nNumPatterns).afMeasurements(1) = CR                           'atPatternData(nNumPatterns).nEndRec - atPatternData(nNumPatterns).nStartRec
         atResults(nNumPatterns).afMeasurements(2) = nConfBars
         atResults(nNumPatterns).afMeasurements(3) = nFibLevel
@@ -729,8 +740,8 @@ Public Class CPatternFibonacci
                 nFibColStart = atBoxes(n - nColStart).nPriceIndex
                 nFibColEnd = atBoxes(Max(n - nCurColNumBoxes - nColStart, 0)).nPriceIndex
                 nDirection = atBoxes(n).nDirection
-                dHigh = IIf(nDirection = enuDirection.Long, oDP.High(nFibColStart), oDP.Low(nFibColStart))
-                dLow = IIf(nDirection = enuDirection.Long, oDP.Low(nFibColEnd), oDP.High(nFibColEnd))
+                dHigh = IIf(nDirection = enuDirection.enuDirectionUp, oDP.High(nFibColStart), oDP.Low(nFibColStart))
+                dLow = IIf(nDirection = enuDirection.enuDirectionUp, oDP.Low(nFibColEnd), oDP.High(nFibColEnd))
                 ' Draws a vertical line at nBrokeRec between the two levels, then a horizontal
                 ' line from each anchor bar to nBrokeRec.
                 oPlot.PlotPriceLine(nBrokeRec, dHigh, nBrokeRec, dLow, manLineColor(nColor), manLineStyle(0), manLineWidth(0))

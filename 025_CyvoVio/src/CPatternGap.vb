@@ -4,6 +4,17 @@ Imports ZenveLor
 Public Class CPatternGap
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Gaps", "GAP", "Price gaps between bars, classed as breakaway, measured, exhaustion or common gaps by the point-and-figure column they open from.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(11, New String() {"Breakaway Boxes", "Measured Boxes", "Exhaustion Boxes", "Gap Offset", "Average Gap Factor", "Average Gap Length", "Box Size", "Reversal", "Gap Type", "Minimum Gap Percent", "Maximum Gap Percent"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {3, 3, 5, 1, 2, 20, 1, 3, enuGapType.All, 5, 100})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Gap Type", "Gap Percent", "Bars Since Reversal"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 
     ''' <summary>
     ''' Values match mafParamValue(8), which selects the gap types AddPattern reports.
@@ -192,7 +203,7 @@ Public Class CPatternGap
 
             oDPPnF = oDP
 
-            oCalculation = oDPPnF.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Long, afParms)
+            oCalculation = oDPPnF.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, afParms)
 
             oCalculation.PointAndFigureData(atPnFColumns, nTotalCycles, atPnFBoxes, nCyclesFilteredOut, afParamSaves)
             ' With no columns either kept or filtered out there is no trend to classify gaps
@@ -229,10 +240,10 @@ Public Class CPatternGap
                     If (GapUp > mafParamValue(4) * afAvgGapUp(nRec - CInt(mafParamValue(3)) - 1) Or GapUp > CInt(mafParamValue(9))) And (GapUp <= CInt(mafParamValue(10))) Then
                         ' The count advances only when AddPattern reports an added pattern, so
                         ' rejected candidates leave no gap in the numbering.
-                        If AddPattern(atFound, atResults, nCurrentPattern, oDP, nRec, enuSignalSign.Buy, GapUp, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
+                        If AddPattern(atFound, atResults, nCurrentPattern, oDP, nRec, enuSignalSign.enuLong, GapUp, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
                     End If
                     If (GapDown > mafParamValue(4) * afAvgGapDown(nRec - CInt(mafParamValue(3)) - 1) Or GapDown > CInt(mafParamValue(9))) And (GapDown <= CInt(mafParamValue(10))) Then
-                        If AddPattern(atFound, atResults, nCurrentPattern, oDP, nRec, enuSignalSign.Sell, GapDown, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
+                        If AddPattern(atFound, atResults, nCurrentPattern, oDP, nRec, enuSignalSign.enuShort, GapDown, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
                     End If
 
                 End If
@@ -282,7 +293,7 @@ Public Class CPatternGap
 
             oDPPnF = oDP
 
-            oCalculation = oDPPnF.GetDPCalculation(enuDPCalculationType.PointAndFigure, enuTerm.Long, afParms)
+            oCalculation = oDPPnF.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermLong, afParms)
 
             oCalculation.PointAndFigureData(atPnFColumns, nTotalCycles, atPnFBoxes, nCyclesFilteredOut, afParamSaves)
             If nTotalCycles = 0 And nCyclesFilteredOut = 0 Then Return Nothing
@@ -308,10 +319,10 @@ Public Class CPatternGap
                     If (GapUp > mafParamValue(4) * afAvgGapUp(nRec - CInt(mafParamValue(3)) - 1) Or GapUp > CInt(mafParamValue(9))) And (GapUp <= CInt(mafParamValue(10))) Then
                         ' Passing Nothing for atResults sends AddPattern's results to a temporary
                         ' that is discarded; only atFound is returned here.
-                        If AddPattern(atFound, Nothing, nCurrentPattern, oDP, nRec, enuSignalSign.Buy, GapUp, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
+                        If AddPattern(atFound, Nothing, nCurrentPattern, oDP, nRec, enuSignalSign.enuLong, GapUp, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
                     End If
                     If (GapDown > mafParamValue(4) * afAvgGapDown(nRec - CInt(mafParamValue(3)) - 1) Or GapDown > CInt(mafParamValue(9))) And (GapDown <= CInt(mafParamValue(10))) Then
-                        If AddPattern(atFound, Nothing, nCurrentPattern, oDP, nRec, enuSignalSign.Sell, GapDown, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
+                        If AddPattern(atFound, Nothing, nCurrentPattern, oDP, nRec, enuSignalSign.enuShort, GapDown, anBarsSinceRev, anDir, anNumBoxes) Then nCurrentPattern = nCurrentPattern + 1
                     End If
 
                 End If
@@ -358,7 +369,7 @@ Public Class CPatternGap
                 With atFoundPatterns(nRec)
                     ' Index 1 of the line color, style and width arrays is for Buy; 0 is for every
                     ' other direction.
-                    nDirection = IIf(.nDirection = enuSignalSign.Buy, 1, 0)
+                    nDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
                     'Enclose the pattern in a rectangle
                     Call GetExtremes(oDP, .nStartRec, .nEndRec, fLowest, fHighest, nStartRec, nEndRec)
                     'Call the function to plot the pattern on the chart
@@ -394,7 +405,7 @@ Public Class CPatternGap
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
 
             With tResult
-                nDirection = IIf(.nDirection = enuSignalSign.Buy, 1, 0)
+                nDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
 
                 ' The rectangle spans the records passed in, not those stored in tResult.
                 Call GetExtremes(oDP, nStartRec, nEndRec, fLowest, fHighest, nStart, nEnd)
@@ -443,7 +454,7 @@ Public Class CPatternGap
                 .dStartDate = oDP.Date(.nStartRec)
                 .nEndRec = nBrokeRec
                 .dEndDate = oDP.Date(nBrokeRec)
-                .nTerm = enuTerm.Long
+                .nTerm = enuTerm.enuTermLong
                 'Pattern code
                 .sPatternCode = "G"   'For Gaps
 
@@ -455,14 +466,14 @@ Public Class CPatternGap
 
                 'Loop through all the possible gap conditions and if one exists call AddResult() to add the pattern
                 Select Case nDirection
-                    Case enuSignalSign.Buy
+                    Case enuSignalSign.enuLong
                         ' Select Case True takes the first case whose condition holds, so the
                         ' order Breakaway, Measured, Exhaustion, then Common settles overlaps.
                         ' When a case matches but mafParamValue(8) excludes that type, no later
                         ' case is tried and no pattern is added. With CommonOnly, a gap that meets
                         ' the breakaway test is dropped rather than reported as common.
                         Select Case True
-                            Case anDir(.nStartRec) = enuDirection.Down And anNumBoxes(.nStartRec) >= mafParamValue(0) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBoxes(.nStartRec) >= mafParamValue(0) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
                                 'Breakaway gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.BreakawayOnly Then
                                     .sSlopeCode = "B"
@@ -472,25 +483,25 @@ Public Class CPatternGap
                                     ' gives "B3".
                                     nCount = anNumBoxes(.nStartRec) - CInt(mafParamValue(0))
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(nCount, 9))
-                                    .nDirection = enuSignalSign.Buy
+                                    .nDirection = enuSignalSign.enuLong
                                     bPatternAdded = True
 
                                 End If
                             ' For Buy, the measured test comes before exhaustion and both need an
                             ' Up column, so a bar meeting both the high and low conditions with
                             ' enough boxes for mafParamValue(1) is classed as measured.
-                            Case anDir(.nStartRec) = enuDirection.Up And anNumBoxes(.nStartRec) >= mafParamValue(1) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBoxes(.nStartRec) >= mafParamValue(1) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
                                 'Measured gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.MeasuredOnly Then
                                     .sSlopeCode = "M"
                                     atResults(nNumPatterns).afMeasurements(0) = 1
                                     nCount = anNumBoxes(.nStartRec) - CInt(mafParamValue(1))
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(nCount, 9))
-                                    .nDirection = enuSignalSign.Buy
+                                    .nDirection = enuSignalSign.enuLong
                                     bPatternAdded = True
 
                                 End If
-                            Case anDir(.nStartRec) = enuDirection.Up And anNumBoxes(.nStartRec) >= mafParamValue(2) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBoxes(.nStartRec) >= mafParamValue(2) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
                                 'Exhaustion gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.ExhaustionOnly Then
                                     .sSlopeCode = "E"
@@ -500,7 +511,7 @@ Public Class CPatternGap
                                     ' An exhaustion gap reports the opposite direction to the gap
                                     ' itself: an up gap gives a Sell, and below, a down gap gives
                                     ' a Buy.
-                                    .nDirection = enuSignalSign.Sell
+                                    .nDirection = enuSignalSign.enuShort
                                     bPatternAdded = True
                                 End If
                             Case Else
@@ -508,7 +519,7 @@ Public Class CPatternGap
                                     'Common gap
                                     .sSlopeCode = "C"
                                     atResults(nNumPatterns).afMeasurements(0) = 3
-                                    .nDirection = enuSignalSign.Buy
+                                    .nDirection = enuSignalSign.enuLong
                                     ' A common gap has no box threshold, so the digit is the raw
                                     ' box count, capped at 9.
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(anNumBoxes(.nStartRec), 9))
@@ -517,38 +528,38 @@ Public Class CPatternGap
                                 End If
 
                         End Select 'Select Case True
-                    Case enuSignalSign.Sell
+                    Case enuSignalSign.enuShort
                         Select Case True
-                            Case anDir(.nStartRec) = enuDirection.Up And anNumBoxes(.nStartRec) >= mafParamValue(0) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBoxes(.nStartRec) >= mafParamValue(0) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
                                 'Breakaway gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.BreakawayOnly Then
                                     .sSlopeCode = "B"
                                     atResults(nNumPatterns).afMeasurements(0) = 0
                                     nCount = anNumBoxes(.nStartRec) - CInt(mafParamValue(0))
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(nCount, 9))
-                                    .nDirection = enuSignalSign.Sell
+                                    .nDirection = enuSignalSign.enuShort
                                     bPatternAdded = True
 
                                 End If
-                            Case anDir(.nStartRec) = enuDirection.Down And anNumBoxes(.nStartRec) >= mafParamValue(1) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBoxes(.nStartRec) >= mafParamValue(1) And oDP.Low(nBrokeRec) < oDP.Low(nBrokeRec - CInt(mafParamValue(3)))
                                 'Measured gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.MeasuredOnly Then
                                     .sSlopeCode = "M"
                                     atResults(nNumPatterns).afMeasurements(0) = 1
                                     nCount = anNumBoxes(.nStartRec) - CInt(mafParamValue(1))
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(nCount, 9))
-                                    .nDirection = enuSignalSign.Sell
+                                    .nDirection = enuSignalSign.enuShort
                                     bPatternAdded = True
 
                                 End If
-                            Case anDir(.nStartRec) = enuDirection.Down And anNumBoxes(.nStartRec) >= mafParamValue(2) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
+                            Case anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBoxes(.nStartRec) >= mafParamValue(2) And oDP.High(nBrokeRec) > oDP.High(nBrokeRec - CInt(mafParamValue(3)))
                                 'Exhaustion gap
                                 If mafParamValue(8) = enuGapType.All Or mafParamValue(8) = enuGapType.ExhaustionOnly Then
                                     .sSlopeCode = "E"
                                     atResults(nNumPatterns).afMeasurements(0) = 2
                                     nCount = anNumBoxes(.nStartRec) - CInt(mafParamValue(2))
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(nCount, 9))
-                                    .nDirection = enuSignalSign.Buy
+                                    .nDirection = enuSignalSign.enuLong
                                     bPatternAdded = True
                                 End If
                             Case Else
@@ -556,7 +567,7 @@ Public Class CPatternGap
                                     'Common gap
                                     .sSlopeCode = "C"
                                     atResults(nNumPatterns).afMeasurements(0) = 3
-                                    .nDirection = enuSignalSign.Sell
+                                    .nDirection = enuSignalSign.enuShort
                                     .sSlopeCode = .sSlopeCode & CStr(Math.Min(anNumBoxes(.nStartRec), 9))
                                     bPatternAdded = True
 
@@ -574,7 +585,7 @@ Public Class CPatternGap
                 ' Capped at 9 for the one-digit time code but stored uncapped in measurement 2.
                 .sTimeCode = CStr(Math.Min(anBarsSinceRev(.nStartRec), 9))
                 atResults(nNumPatterns).afMeasurements(2) = anBarsSinceRev(.nStartRec)
-                .nType = enuPatternType.Bar
+                .nType = enuPatternType.enuPatternFormed
             End With
 
             'If the pattern was added succesfully get the description and the summary

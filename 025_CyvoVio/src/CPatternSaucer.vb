@@ -12,6 +12,17 @@ Imports ZenveLor
 Public Class CPatternSaucer
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Saucers", "SAU", "Saucer bottoms: four short-term valleys rising out of a long-term low, broken upward past the rim.")
+        InitializeDisplaySettings(1, New String() {"Saucer"}, New Color() {Color.Green})
+        InitializeParameters(4, New String() {"Minimum Bars Between", "Rim Height Factor", "Minimum Length", "Maximum Length"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {10, 0.5, 10, 100})
+        mabParmIsEditable = New Boolean() {True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Length", "Slope", "Time"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     Public mabParmIsEditable() As Boolean
 
     Private mnNumUserEditable As Integer
@@ -161,13 +172,13 @@ Public Class CPatternSaucer
             End If
 
             With CType(oDP, COTDPBase)
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.ShortTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, afPHash)
                 ' As FindLastPPs reads them, each array holds per record the index of the latest
                 ' zigzag peak (0) or valley (1), with -1 for none.
                 anZZP = oCalc.ArrayIntegerData(0)
                 anZZV = oCalc.ArrayIntegerData(1)
 
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.LongTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermLong, afPHash)
                 anZZPLong = oCalc.ArrayIntegerData(0)
                 anZZVLong = oCalc.ArrayIntegerData(1)
 
@@ -274,10 +285,10 @@ Public Class CPatternSaucer
             End If
 
             With CType(oDP, COTDPBase)
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.ShortTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, afPHash)
                 anZZP = oCalc.ArrayIntegerData(0)
                 anZZV = oCalc.ArrayIntegerData(1)
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.LongTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermLong, afPHash)
                 anZZPLong = oCalc.ArrayIntegerData(0)
                 anZZVLong = oCalc.ArrayIntegerData(1)
 
@@ -395,10 +406,10 @@ Public Class CPatternSaucer
 
             If (oDP Is Nothing) OrElse (oDP.NumRec = 0) Then Exit Sub
             With CType(oDP, COTDPBase)
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.ShortTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, afPHash)
                 anZZP = oCalc.ArrayIntegerData(0)
                 anZZV = oCalc.ArrayIntegerData(1)
-                oCalc = .GetDPCalculation(enuDPCalculationType.ZigZag, enuTerm.LongTerm, afPHash)
+                oCalc = .GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermLong, afPHash)
                 anZZPLong = oCalc.ArrayIntegerData(0)
                 anZZVLong = oCalc.ArrayIntegerData(1)
 
@@ -466,19 +477,19 @@ Public Class CPatternSaucer
             ' Lengths of 17 to 32 bars are medium term.
             Select Case True
                 Case nLength <= 16
-                    .nTerm = enuTerm.ShortTerm
+                    .nTerm = enuTerm.enuTermShort
                 Case nLength >= 33
-                    .nTerm = enuTerm.LongTerm
+                    .nTerm = enuTerm.enuTermLong
                 Case Else
-                    .nTerm = enuTerm.MediumTerm
+                    .nTerm = enuTerm.enuTermMedium
             End Select
-            .nDirection = CPatternBase.enuSignalSign.Long
+            .nDirection = CPatternBase.enuSignalSign.enuLong
             .sPatternCode = "S"
             ' A slope of 2.34 gives code 23. Codes stop at 40 and time codes at 16, while the
             ' measurements keep the raw values.
             .sSlopeCode = System.Math.Min(40, CInt(fSlope * 10))
             .sTimeCode = System.Math.Min(16, CInt(fTime))
-            .nType = CPatternBase.enuPatternType.Indicator
+            .nType = CPatternBase.enuPatternType.enuPatternFormed
         End With
 
         AddResult(atPatternData, nNumPatterns, atResults, False)

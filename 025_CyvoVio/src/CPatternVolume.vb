@@ -8,6 +8,17 @@ Imports System.Runtime.InteropServices
 Public Class CPatternVolume
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Volume", "VOL", "Volume spikes within a band around the average volume, followed by a breakout: climaxes after long point-and-figure columns and trend breaks after shorter ones.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(9, New String() {"Climax Boxes", "Trend Boxes", "Breakout Offset", "Volume Average Length", "Box Size", "Reversal", "Volume Type", "Minimum Volume Factor", "Maximum Volume Factor"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {5, 3, 1, 20, 1, 3, enuVolumeType.All, 1.5, 10})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Volume Type", "Bars Since Reversal", "Volume Ratio"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
     ''' <summary>
     ''' Values 0, 1 and 2 are compared with CInt(mafParamValue(6)). Any other value matches neither
     ''' filter, so both kinds are found, as with All.
@@ -165,7 +176,7 @@ Public Class CPatternVolume
 
             ' The cast needs oDP to be a COTDPBase at run time, otherwise it throws
             ' InvalidCastException.
-            oCalcResults = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.dcPointAndFigureReversal, enuTerm.edcPatternTerm, afParams)
+            oCalcResults = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
             oCalcResults.PointAndFigureData(atColumn, nNumBarsToRun, atBox, nNumRev, vTemp)
             ' Nothing is returned only when both the bar count and the reversal count are zero.
             If nNumBarsToRun = 0 And nNumRev = 0 Then
@@ -206,21 +217,21 @@ Public Class CPatternVolume
                     fVolume = (adVolume(nPrev) - afMAAverageVolume(nPrev)) / afMAAverageVolume(nPrev)
                     ' Same classification and order as the full scan. Both paths must stay in step
                     ' or single-range and full results differ.
-                    If atDirection(nPrev) = enuDirection.dcLong And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
+                    If atDirection(nPrev) = enuDirection.enuDirectionUp And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
                         'Climax Buy
-                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBullLow, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
+                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuLong, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
                         nNumPatterns += 1
-                    ElseIf atDirection(nPrev) = enuDirection.dcShort And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionDown And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
                         'Trend Buy
-                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBullLow, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
+                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuLong, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
                         nNumPatterns += 1
-                    ElseIf atDirection(nPrev) = enuDirection.dcShort And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionDown And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
                         'Climax Sell
-                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBearHi, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
+                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuShort, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
                         nNumPatterns += 1
-                    ElseIf atDirection(nPrev) = enuDirection.dcLong And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionUp And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
                         'Trend Sell
-                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBearHi, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
+                        AddPattern(atPatternData, atPatternResults, nNumPatterns, oDP, nRecCount, enuSignalSign.enuShort, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
                         nNumPatterns += 1
                     End If
                 End If
@@ -265,7 +276,7 @@ Public Class CPatternVolume
             afParams(2) = CInt(mafParamValue(5))  'HL percent
             afParams(3) = mnNumBarsToRun 'this is a special bar array (of beginning rev values) so we must send the number of bars to run
 
-            oCalcResults = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.dcPointAndFigureReversal, enuTerm.edcPatternTerm, afParams)
+            oCalcResults = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParams)
             oCalcResults.PointAndFigureData(atColumn, nNumBarsToRun, atBox, nNumRev, vTemp)
             If nNumBarsToRun = 0 And nNumRev = 0 Then
                 FindAllPatterns = Nothing
@@ -311,20 +322,20 @@ Public Class CPatternVolume
                     ' higher high) of at least parameter 0 boxes. A trend needs a column running
                     ' against it of at least parameter 1 boxes. Parameter 6 drops climaxes when
                     ' TrendOnly and trends when ClimaxOnly.
-                    If atDirection(nPrev) = enuDirection.dcLong And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
+                    If atDirection(nPrev) = enuDirection.enuDirectionUp And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
                         'Climax Buy
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBullLow, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuLong, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
                         nNumPatterns += 1
-                    ElseIf atDirection(nPrev) = enuDirection.dcShort And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBullLow, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionDown And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.High(nRecCount) > oDP.High(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuLong, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
                         nNumPatterns += 1
                         'Trend Buy
-                    ElseIf atDirection(nPrev) = enuDirection.dcShort And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionDown And anNumBoxes(nPrev) >= mafParamValue(0) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.TrendOnly Then
                         'Climax Sell
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBearHi, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuShort, fVolume, nBarNumAtStartPrevBox, anNumBoxes, True)
                         nNumPatterns += 1
-                    ElseIf atDirection(nPrev) = enuDirection.dcLong And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuBearHi, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
+                    ElseIf atDirection(nPrev) = enuDirection.enuDirectionUp And anNumBoxes(nPrev) >= mafParamValue(1) And oDP.Low(nRecCount) < oDP.Low(nPrev) And Not CInt(mafParamValue(6)) = enuVolumeType.ClimaxOnly Then
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, nRecCount, enuSignalSign.enuShort, fVolume, nBarNumAtStartPrevBox, anNumBoxes, False)
                         nNumPatterns += 1
                         'Trend Sell
                     End If
@@ -358,7 +369,7 @@ Public Class CPatternVolume
 
             For nNumTotalPatterns = 0 To tResults.Length - 1
                 ' 1 for bullish and 0 for bearish. The value selects the entry of manLineColor.
-                nNameState = IIf(tResults(nNumTotalPatterns).nDirection = enuSignalSign.enuBullLow, 1, 0)
+                nNameState = IIf(tResults(nNumTotalPatterns).nDirection = enuSignalSign.enuLong, 1, 0)
                 'get low & high
                 Call GetExtremes(oDP, tResults(nNumTotalPatterns).nStartRec, tResults(nNumTotalPatterns).nEndRec, fHigh, fLow, nHi, nLow)
                 'plot everything
@@ -387,7 +398,7 @@ Public Class CPatternVolume
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
 
             ' Colour index 1 for bullish and 0 for bearish, as in PlotAllPatterns.
-            nColor = IIf(tResult.nDirection = enuSignalSign.enuBullLow, 1, 0)
+            nColor = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
             ' The rectangle and lines use the passed nStartRec and nEndRec, not the records in
             ' tResult. nEndRec - 2 must be a valid record.
             Call GetExtremes(oDP, nStartRec, nEndRec, fHigh, fLow, nHi, nLow)
@@ -430,7 +441,7 @@ Public Class CPatternVolume
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.edcSignal
+            .nTerm = enuTerm.enuTermMedium
             .nDirection = nDirection
             .sPatternCode = "V" 'volume
             nCurRevBar = nBrokeRec - CType(mafParamValue(2), Integer) - 1
@@ -448,7 +459,7 @@ Public Class CPatternVolume
             ' 7 at 1.5, the ratio 0.33 rounds by CInt to 0.
             .sTimeCode = Math.Min(CInt(fVolume / mafParamValue(7)), 9)
             atResults(nNumPatterns).afMeasurements(2) = fVolume
-            .nType = enuPatternType.ptPriceBased
+            .nType = enuPatternType.enuPatternFormed
         End With
 
         'Add the pattern and then retrieve and save the description

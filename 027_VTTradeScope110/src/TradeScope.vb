@@ -7,6 +7,15 @@ Imports System.Runtime.InteropServices
 Public Class CTradeScopeBias
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("TradeScope Bias", "TSB", "Mean probability of the TradeScope bins above the anchor price less the mean of those below it.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(0, "Symbol", enuParamType.enuParamTypeBoolean, 0)
+        InitializeParameters(1, "TradeScope", enuParamType.enuParamTypeString, 0)
+        InitializeParametersString(1, New Integer() {1}, New String() {""})
+        InitializeDisplaySettings(1, New String() {"Bias"})
+    End Sub
+
     ''' <summary>
     ''' Must read the same parameter index as GetEntryFilterData.
     ''' </summary>
@@ -19,7 +28,7 @@ Public Class CTradeScopeBias
         Try
             Dim sTradeScopeToUse As String = ParameterValueString(1)
             Dim oTS As New VTVotingEngine110.CTradeScope(sTradeScopeToUse, "", False)
-            If Not oTS.Trained Then
+            If Not oTS.Trained(True) Then
                 sErrorDescription = String.Format("TradeScope {0} not available.", sTradeScopeToUse)
                 Return False
             End If
@@ -60,7 +69,7 @@ Public Class CTradeScopeBias
         Try
             Dim sTradeScopeToUse As String = ParameterValueString(1)
             Dim oTS As New VTVotingEngine110.CTradeScope(sTradeScopeToUse, "", False)
-            If Not oTS.Trained Then Return False
+            If Not oTS.Trained(True) Then Return False
 
             Call oTS.InitializeIndicator() 'prep for ease of access to indicator-format results
 
@@ -117,6 +126,16 @@ End Class
 Public Class CTradeScopeProbability
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("TradeScope Probability", "TSP", "Probabilities of the TradeScope bins a number of segments above and below the middle bin.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(0, "Symbol", enuParamType.enuParamTypeBoolean, 0)
+        InitializeParameters(1, "Segment", enuParamType.enuParamTypeInteger, 0)
+        InitializeParameters(2, "TradeScope", enuParamType.enuParamTypeString, 0)
+        InitializeParametersString(1, New Integer() {2}, New String() {""})
+        InitializeDisplaySettings(2, New String() {"Upper", "Lower"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sPROC As String = "CTradeScopeProbability.ValidParameters"
         Dim sNativeInfo As String = ""
@@ -124,7 +143,7 @@ Public Class CTradeScopeProbability
         Try
             Dim sTradeScopeToUse As String = ParameterValueString(2)
             Dim oTS As New VTVotingEngine110.CTradeScope(sTradeScopeToUse, "", False)
-            If Not oTS.Trained Then
+            If Not oTS.Trained(True) Then
                 sErrorDescription = String.Format("TradeScope {0} not available.", sTradeScopeToUse)
                 Return False
             End If
@@ -170,7 +189,7 @@ Public Class CTradeScopeProbability
         Try
             Dim sTradeScopeToUse As String = ParameterValueString(2)
             Dim oTS As New VTVotingEngine110.CTradeScope(sTradeScopeToUse, "", False)
-            If Not oTS.Trained Then Return False
+            If Not oTS.Trained(True) Then Return False
 
             Call oTS.InitializeIndicator() 'prep for ease of access to indicator-format results
 

@@ -4,6 +4,18 @@ Imports ZenveLor
 Public Class CPatternCandle3
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Candlesticks", "CAN3", "One-, two-, three- and five-bar candlestick patterns, their trend read from the MACD histogram, optionally narrowed to one candle pattern.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(1, New String() {"Candle Pattern"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum}, _
+                             New Single() {enuCandle.All})
+        mabParmIsEditable = New Boolean() {True}
+        InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     ''' <summary>
     ''' Values are positional. FilterSubpattern compares CInt(mafParamValue(0)) with these members,
     ''' and All (0) turns filtering off. Hammer through ThreeMethods run from 1 to 24 in the same
@@ -284,8 +296,8 @@ Public Class CPatternCandle3
                     ' get a direction or any pattern call. For example, 12 - 9 = 3 passes, while
                     ' 20 - 10 = 10 skips bar j. A histogram value of exactly 0 counts as
                     ' Descending.
-                    anCandleDirection(j) = IIf(afMACDHist(j) > 0, enuDirection.Ascending,
-                        enuDirection.Descending)
+                    anCandleDirection(j) = IIf(afMACDHist(j) > 0, enuDirection.enuDirectionUp,
+                        enuDirection.enuDirectionDown)
 
                     ' Arguments are positional and not in the order the locals are declared. Check
                     ' each position against the CandleMeasurements signature before moving one.
@@ -409,8 +421,8 @@ Public Class CPatternCandle3
 
                 ' trend filter the patterns
                 If oDPOT.ArrTBO(j) - oDPOT.ArrTBO(j - 5) <= 5 Then
-                    anCandleDirection(j) = IIf(afMACDHist(j) > 0, enuDirection.Ascending,
-                        enuDirection.Descending)
+                    anCandleDirection(j) = IIf(afMACDHist(j) > 0, enuDirection.enuDirectionUp,
+                        enuDirection.enuDirectionDown)
 
                     CandleMeasurements(oDP.ArrOpen, oDP.ArrClose, oDP.ArrHigh, oDP.ArrLow,
                         fCandleRange, fBullishCandleBody, fBullishUpperShadow, fBearishCandleRange, fRangeAvg, fUpperShadow,
@@ -506,8 +518,8 @@ Public Class CPatternCandle3
                 With tPatternData(lLoop1)
                     ' Any direction other than Bullish draws with the Descending color, style and
                     ' width. nDir is the index into the manLine arrays.
-                    nDir = IIf(.nDirection = enuSignalSign.Bullish,
-                            enuDirection.Ascending, enuDirection.Descending)
+                    nDir = IIf(.nDirection = enuSignalSign.enuLong,
+                            enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
 
                     ' get the high/low over the range of the detected pattern
                     Call GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow,
@@ -559,7 +571,7 @@ Public Class CPatternCandle3
 
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
 
-            nDir = IIf(tResult.nDirection = enuSignalSign.Bullish, enuDirection.Ascending, enuDirection.Descending)
+            nDir = IIf(tResult.nDirection = enuSignalSign.enuLong, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
 
             ' get the high/low over the range of the detected pattern
             Call GetExtremes(oDP, nStartRec, nEndRec, fHigh, fLow, nHighRec, nLowRec)

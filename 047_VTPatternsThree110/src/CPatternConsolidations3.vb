@@ -9,6 +9,18 @@ Imports ZenveLor
 Public Class CPatternConsolidations3
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Consolidations", "CON3", "Narrow support and resistance bands of opens and closes, left by a close outside the band, classed by slope, height and the close against a 14-day average.")
+        InitializeDisplaySettings(3, New String() {"Bearish", "Bullish", "Trend Line"})
+        InitializeParameters(5, New String() {"Consolidation Type", "Band Width (ATR)", "Minimum Length", "Maximum Length", "Lead-in Distance (ATR)"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
+                             New Single() {enuConsolidationType.All, 3, 10, 250, 1})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True}
+        InitializeSystemMeasurements(6, New String() {"Length", "Support Position", "Resistance Position", "Lower Slope", "Higher Slope", "Average Slope"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     ''' <summary>
     ''' Values 1 to 20 are what parameter 0 selects in FilterSubpattern, and 0 keeps every kind. The
     ''' order also matches GetAllPatternCodes, where array index = value - 1.
@@ -377,7 +389,7 @@ Public Class CPatternConsolidations3
                                         ' Pattern found.
                                         CalculateMeasurements(oDP, afClose, afOpen, nLastXGoodDP, ix, nXSupport, fSupport, nXResistance, fResistance, _
                                                 nLength, fSupportPosition, fResistancePosition, fLowerSlope, fHigherSlope, fStartHeight, fEndHeight)
-                                        AddPattern(atResults, nNumPatterns, adTime(nLastXGoodDP), adTime(ix), enuSignalSign.Long, nLength, fSupportPosition, fResistancePosition, _
+                                        AddPattern(atResults, nNumPatterns, adTime(nLastXGoodDP), adTime(ix), enuSignalSign.enuLong, nLength, fSupportPosition, fResistancePosition, _
                                                 fLowerSlope, fHigherSlope, fStartHeight, fEndHeight, (fDelta > 0))
 
                                     End If
@@ -407,7 +419,7 @@ Public Class CPatternConsolidations3
                                         ' Pattern found.
                                         CalculateMeasurements(oDP, afClose, afOpen, nLastXGoodDP, ix, nXSupport, fSupport, nXResistance, fResistance, _
                                                 nLength, fSupportPosition, fResistancePosition, fLowerSlope, fHigherSlope, fStartHeight, fEndHeight)
-                                        AddPattern(atResults, nNumPatterns, adTime(nLastXGoodDP), adTime(ix), enuSignalSign.Short, nLength, fSupportPosition, fResistancePosition, _
+                                        AddPattern(atResults, nNumPatterns, adTime(nLastXGoodDP), adTime(ix), enuSignalSign.enuShort, nLength, fSupportPosition, fResistancePosition, _
                                                 fLowerSlope, fHigherSlope, fStartHeight, fEndHeight, (fDelta > 0))
 
                                     End If
@@ -466,7 +478,7 @@ Public Class CPatternConsolidations3
 
             For Each tResult As ZenveLor.CPatternBase.TypePatternResult In tDetectResults
                 With tPatterns(nPatternCount)
-                    .nType = enuPatternType.Shakeout
+                    .nType = enuPatternType.enuPatternFormed
                     .nStartRec = oDP.FindRecordByDate(tResult.dStartDate)
                     .dStartDate = tResult.dStartDate
                     .nEndRec = oDP.FindRecordByDate(tResult.dEndDate)
@@ -477,11 +489,11 @@ Public Class CPatternConsolidations3
                     ' to 32 is Medium, and 33 or more is Long.
                     Select Case True
                         Case nLength <= 16
-                            .nTerm = enuTerm.Short
+                            .nTerm = enuTerm.enuTermShort
                         Case nLength >= 33
-                            .nTerm = enuTerm.Long
+                            .nTerm = enuTerm.enuTermLong
                         Case Else
-                            .nTerm = enuTerm.Medium
+                            .nTerm = enuTerm.enuTermMedium
                     End Select
                 End With
                 tPatterns(nPatternCount).sPatternCode = GetPatternCodeFromKey(tResult.sPatternKey)
@@ -593,7 +605,7 @@ Public Class CPatternConsolidations3
             afClose = oDP.ArrClose
 
             ' Pick the line index to specify the direction, i.e., bullish or bearish patterns.
-            nLineIndex = IIf(tResult.nDirection = enuSignalSign.Long, 1, 0)
+            nLineIndex = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
 
             ' --------------------------------------------------------------------------------
             ' Plot patterns
@@ -612,7 +624,7 @@ Public Class CPatternConsolidations3
             oIndicatorLib.indSimpleMovAvg(0, oDP.NumRec, afClose, nTrendlineLength, afTrendline)
 
             ' Find the breakout point or anchor.
-            If tResult.nDirection = enuSignalSign.Long Then
+            If tResult.nDirection = enuSignalSign.enuLong Then
                 ' Continuation is rebuilt from the close against the average at the start, the
                 ' same sign test FindPatterns used, but without its ATR threshold.
                 FindAnchor(oDP, afOpen, afClose, nStartRec, nEndRec, True, nXTrendlinePoint, fTrendlinePoint, afClose(nStartRec) > afTrendline(nStartRec))
@@ -737,7 +749,7 @@ Public Class CPatternConsolidations3
 
         afCalculationScale(0) = 0
         With oDP
-            With DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(enuDPCalculationType.XStartEnd, enuTerm.Medium, afCalculationScale)
+            With DirectCast(oDP, ZenveLor.COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermMedium, afCalculationScale)
                 ' This is the same rule used for the array choice below and for the anchor price.
                 bSearch = (bLong And bContinuation) Or (Not bLong And Not bContinuation)
                 anData = .ArrayIntegerData(IIf(bSearch, 1, 0))
@@ -791,14 +803,14 @@ Public Class CPatternConsolidations3
         ' The form date is the end date, when the close leaves the band.
         atResults(nNumPatterns).dFormDate = dEndDate
 
-        Dim bLong As Boolean = (nDirection = enuSignalSign.Long)
+        Dim bLong As Boolean = (nDirection = enuSignalSign.enuLong)
         If bLong Then
-            atResults(nNumPatterns).nDirection = enuSignalSign.Long
+            atResults(nNumPatterns).nDirection = enuSignalSign.enuLong
         Else
-            atResults(nNumPatterns).nDirection = enuSignalSign.Short
+            atResults(nNumPatterns).nDirection = enuSignalSign.enuShort
         End If
 
-        atResults(nNumPatterns).nType = enuPatternType.Shakeout
+        atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
 
         atResults(nNumPatterns).afMeasurements(0) = nLength
         atResults(nNumPatterns).afMeasurements(1) = fSupportPosition
@@ -812,11 +824,11 @@ Public Class CPatternConsolidations3
         Select Case True
             ' Must stay in step with the term thresholds in FindAllPatterns.
             Case nLength <= 16
-                nTerm = enuTerm.Short
+                nTerm = enuTerm.enuTermShort
             Case nLength >= 33
-                nTerm = enuTerm.Long
+                nTerm = enuTerm.enuTermLong
             Case Else
-                nTerm = enuTerm.Medium
+                nTerm = enuTerm.enuTermMedium
         End Select
         atResults(nNumPatterns).nTerm = nTerm
 

@@ -10,6 +10,18 @@ Imports ZenveLor
 Public Class CPatternFibonacci3
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Fibonacci", "FIB3", "Closes crossing the 38, 50 or 62 percent level between a swing's support and resistance, in short, intermediate and long swings.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(6, New String() {"Ratio", "Minimum Length", "Maximum Length", "Short Minimum Height (ATR)", "Intermediate Minimum Height (ATR)", "Long Minimum Height (ATR)"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {enuRatio.All, 10, 100, 2, 3, 4})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True}
+        InitializeSystemMeasurements(4, New String() {"Length", "Pivot Position", "Height", "Ratio"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     Public mabParmIsEditable() As Boolean
 
     ''' <summary>
@@ -339,7 +351,7 @@ Public Class CPatternFibonacci3
             Dim nLength As Integer
             For Each tResult In atFoundPatterns
                 With atPatternData(nNumPatterns)
-                    .nType = enuPatternType.TwoLineFormation
+                    .nType = enuPatternType.enuPatternFormed
                     .nStartRec = oDP.FindRecordByDate(tResult.dStartDate)
                     .dStartDate = tResult.dStartDate
                     .nEndRec = oDP.FindRecordByDate(tResult.dEndDate)
@@ -350,11 +362,11 @@ Public Class CPatternFibonacci3
 
                     Select Case True
                         Case nLength <= 16
-                            .nTerm = enuTerm.ShortTerm
+                            .nTerm = enuTerm.enuTermShort
                         Case nLength >= 33
-                            .nTerm = enuTerm.LongTerm
+                            .nTerm = enuTerm.enuTermLong
                         Case Else
-                            .nTerm = enuTerm.MediumTerm
+                            .nTerm = enuTerm.enuTermMedium
                     End Select
 
                 End With
@@ -517,11 +529,11 @@ Public Class CPatternFibonacci3
 
         Select Case True
             Case nLength <= 16
-                nTerm = enuTerm.ShortTerm
+                nTerm = enuTerm.enuTermShort
             Case nLength >= 33
-                nTerm = enuTerm.LongTerm
+                nTerm = enuTerm.enuTermLong
             Case Else
-                nTerm = enuTerm.MediumTerm
+                nTerm = enuTerm.enuTermMedium
         End Select
 
         atResults(nNumPatterns).nTerm = nTerm

@@ -10,6 +10,18 @@ Imports ZenveLor
 Public Class CPatternGap3
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Gaps", "GAP3", "Price gaps between bars, classed as breakaway, measured, exhaustion or common gaps by the MACD histogram run before them.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(9, New String() {"Gap Type", "Breakaway Run", "Measured Run Minimum", "Measured Run Maximum", "Gap Offset", "Average Gap Factor", "Average Gap Length", "Minimum Gap Percent", "Maximum Gap Percent"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {enuGapType.All, 5, 2, 5, 1, 2, 20, 5, 100})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Gap Type", "Gap Percent", "MACD Histogram"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
 
     Public mabParmIsEditable() As Boolean
 
@@ -173,7 +185,7 @@ Public Class CPatternGap3
             Dim firstRec As Integer = Math.Max(nStartRec, CInt(mafParamValue(6)) + CInt(mafParamValue(4)))
             For i = firstRec To nEndRec
                 ' Direction is Down whenever the histogram is zero or negative.
-                aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.Up, enuDirection.Down)
+                aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
                 If i > 0 Then
                     ' aiNum counts bars since the direction last flipped and is 0 on the flip bar.
                     ' Slots before the first loop bar stay 0, so run lengths count only from
@@ -212,7 +224,7 @@ Public Class CPatternGap3
                     ' blocks every other check here.
                     If abIsBreakawayMeasuredUp(i) Then
                         'Breakaway Gap
-                        bErr = Not AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.Buy, afGapUpPerc(i), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.enuLong, afGapUpPerc(i), aMACDHist, aiDir, aiNum)
                         ' AddPattern returns True only when a pattern was recorded. The count
                         ' grows only then, so a rejected slot is overwritten by the next call.
                         If Not bErr Then
@@ -228,13 +240,13 @@ Public Class CPatternGap3
 
                         ' The gap size passed is that of the flagged earlier bar, not the current
                         ' one.
-                        bErr = Not AddExhaustion(atPatternData, atResults, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.Buy, afGapUpPerc(lGapRec), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddExhaustion(atPatternData, atResults, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.enuLong, afGapUpPerc(lGapRec), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
                     ElseIf abIsBreakawayMeasuredDown(i) Then
                         'Breakaway Gap
-                        bErr = Not AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.Sell, afGapDownPerc(i), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.enuShort, afGapDownPerc(i), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
@@ -244,7 +256,7 @@ Public Class CPatternGap3
                         If abIsBreakawayMeasuredDown(i - 2) Then lGapRec = i - 2
                         If abIsBreakawayMeasuredDown(i - 3) Then lGapRec = i - 3
 
-                        bErr = Not AddExhaustion(atPatternData, atResults, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.Sell, afGapDownPerc(lGapRec), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddExhaustion(atPatternData, atResults, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.enuShort, afGapDownPerc(lGapRec), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
@@ -302,7 +314,7 @@ Public Class CPatternGap3
             Call MovingAverageGap(0, oDP.NumRec - 1, aHigh, aLow, afAvgGapUp, afAvgGapDown)
             ' The same lookback rule as in FindPatterns applies, and run counts start at this bar.
             For i = CInt(mafParamValue(6)) + CInt(mafParamValue(4)) To oDP.NumRec - 1
-                aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.Up, enuDirection.Down)
+                aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
                 If i > 0 Then
                     aiNum(i) = aiNum(i - 1) + 1
                     If aiDir(i - 1) <> aiDir(i) Then
@@ -324,7 +336,7 @@ Public Class CPatternGap3
 
                     If abIsBreakawayMeasuredUp(i) Then
                         'Breakaway Gap
-                        bErr = Not Me.AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.Buy, afGapUpPerc(i), aMACDHist, aiDir, aiNum)
+                        bErr = Not Me.AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.enuLong, afGapUpPerc(i), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
@@ -334,13 +346,13 @@ Public Class CPatternGap3
                         If abIsBreakawayMeasuredUp(i - 2) Then lGapRec = i - 2
                         If abIsBreakawayMeasuredUp(i - 3) Then lGapRec = i - 3
 
-                        bErr = Not AddExhaustion(atPatternData, Nothing, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.Buy, afGapUpPerc(lGapRec), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddExhaustion(atPatternData, Nothing, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.enuLong, afGapUpPerc(lGapRec), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
                     ElseIf abIsBreakawayMeasuredDown(i) Then
                         'Breakaway Gap
-                        bErr = Not Me.AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.Sell, afGapDownPerc(i), aMACDHist, aiDir, aiNum)
+                        bErr = Not Me.AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, CPatternBase.enuSignalSign.enuShort, afGapDownPerc(i), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
@@ -350,7 +362,7 @@ Public Class CPatternGap3
                         If abIsBreakawayMeasuredDown(i - 2) Then lGapRec = i - 2
                         If abIsBreakawayMeasuredDown(i - 3) Then lGapRec = i - 3
 
-                        bErr = Not AddExhaustion(atPatternData, Nothing, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.Sell, afGapDownPerc(lGapRec), aMACDHist, aiDir, aiNum)
+                        bErr = Not AddExhaustion(atPatternData, Nothing, nNumPatterns, oDP, lGapRec, i, CPatternBase.enuSignalSign.enuShort, afGapDownPerc(lGapRec), aMACDHist, aiDir, aiNum)
                         If Not bErr Then
                             nNumPatterns += 1
                         End If
@@ -387,7 +399,7 @@ Public Class CPatternGap3
             For i = 0 To atPatternData.Length - 1
                 ' Color, style and width slot 1 is used for Buy patterns and slot 0 for all
                 ' others.
-                iColor = IIf(atPatternData(i).nDirection = CPatternBase.enuSignalSign.Buy, 1, 0)
+                iColor = IIf(atPatternData(i).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
                 Call GetExtremes(oDP, atPatternData(i).nStartRec, atPatternData(i).nEndRec, fExtL, fExtH, nExtRecL, nExtRec)
                 oPlot.PlotPriceEngulfRect(atPatternData(i).nStartRec, atPatternData(i).nEndRec, fExtH, fExtL, Me.manLineColor(iColor), Me.manLineStyle(iColor), Me.manLineWidth(iColor))
             Next i
@@ -408,7 +420,7 @@ Public Class CPatternGap3
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return
             ' The rectangle spans the nStartRec and nEndRec passed in, not records stored in
             ' tResult. Only the direction of tResult is used.
-            iColor = IIf(tResult.nDirection = CPatternBase.enuSignalSign.Buy, 1, 0)
+            iColor = IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
             Call GetExtremes(oDP, nStartRec, nEndRec, fExtL, fExtH, nExtRecL, nExtRec)
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, fExtH, fExtL, Me.manLineColor(iColor), Me.manLineStyle(iColor), Me.manLineWidth(iColor))
         Catch e As System.Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, ex_stack)
@@ -447,13 +459,13 @@ Public Class CPatternGap3
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.ShortTerm
+            .nTerm = enuTerm.enuTermShort
 
             ' For an up gap, breakaway needs a prior down run of at least slot 1 bars. Measured
             ' needs an up run of at least slot 2 bars and fewer than slot 3. Both also need the
             ' break-bar high to reach the gap-bar high. Any other case is common.
-            If nDirection = CPatternBase.enuSignalSign.Buy Then
-                If anDir(.nStartRec) = enuDirection.Down And anNumBars(.nStartRec) >= mafParamValue(1) And oDP.High(nBrokeRec) >= oDP.High(nBrokeRec - CInt(mafParamValue(4))) Then
+            If nDirection = CPatternBase.enuSignalSign.enuLong Then
+                If anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBars(.nStartRec) >= mafParamValue(1) And oDP.High(nBrokeRec) >= oDP.High(nBrokeRec - CInt(mafParamValue(4))) Then
                     'Breakaway gap
                     If CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 1 Then
                         ' When the slot 0 filter rejects a matched type, nothing is recorded. The
@@ -464,10 +476,10 @@ Public Class CPatternGap3
                         ' capped at 9.
                         iMin = anNumBars(.nStartRec) - CInt(mafParamValue(1))
                         .sSlopeCode = CStr(Math.Min(iMin, 9))
-                        .nDirection = CPatternBase.enuSignalSign.Buy
+                        .nDirection = CPatternBase.enuSignalSign.enuLong
                         bErr = True
                     End If
-                ElseIf anDir(.nStartRec) = enuDirection.Up And _
+                ElseIf anDir(.nStartRec) = enuDirection.enuDirectionUp And _
                     anNumBars(.nStartRec) >= mafParamValue(2) And _
                     anNumBars(.nStartRec) < mafParamValue(3) And _
                     oDP.High(nBrokeRec) >= oDP.High(nBrokeRec - CInt(mafParamValue(4))) Then
@@ -477,7 +489,7 @@ Public Class CPatternGap3
                         atResults(nNumPatterns).afMeasurements(0) = 1
                         iMin = anNumBars(.nStartRec) - CInt(mafParamValue(2))
                         .sSlopeCode = CStr(Math.Min(iMin, 9))
-                        .nDirection = CPatternBase.enuSignalSign.Buy
+                        .nDirection = CPatternBase.enuSignalSign.enuLong
                         bErr = True
                     End If
                 Else
@@ -485,7 +497,7 @@ Public Class CPatternGap3
                     If CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 4 Then
                         .sPatternCode = "C"
                         atResults(nNumPatterns).afMeasurements(0) = 3
-                        .nDirection = CPatternBase.enuSignalSign.Buy
+                        .nDirection = CPatternBase.enuSignalSign.enuLong
                         ' For a common gap, the first digit is the raw run length capped at 9.
                         .sSlopeCode = CStr(Math.Min(anNumBars(.nStartRec), 9))
                         bErr = True
@@ -493,17 +505,17 @@ Public Class CPatternGap3
                 End If
             Else
                 ' This mirrors the up case for down gaps, with trends reversed and lows compared.
-                If anDir(.nStartRec) = enuDirection.Up And anNumBars(.nStartRec) >= mafParamValue(1) And oDP.Low(nBrokeRec) <= oDP.Low(nBrokeRec - CInt(mafParamValue(4))) Then
+                If anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBars(.nStartRec) >= mafParamValue(1) And oDP.Low(nBrokeRec) <= oDP.Low(nBrokeRec - CInt(mafParamValue(4))) Then
                     'Breakaway gap
                     If CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 1 Then
                         .sPatternCode = "B"
                         atResults(nNumPatterns).afMeasurements(0) = 0
                         iMin = anNumBars(.nStartRec) - CInt(mafParamValue(1))
                         .sSlopeCode = CStr(Math.Min(iMin, 9))
-                        .nDirection = CPatternBase.enuSignalSign.Sell
+                        .nDirection = CPatternBase.enuSignalSign.enuShort
                         bErr = True
                     End If
-                ElseIf anDir(.nStartRec) = enuDirection.Down And _
+                ElseIf anDir(.nStartRec) = enuDirection.enuDirectionDown And _
                     anNumBars(.nStartRec) >= mafParamValue(2) And _
                     anNumBars(.nStartRec) < mafParamValue(3) And _
                     oDP.Low(nBrokeRec) <= oDP.Low(nBrokeRec - CInt(mafParamValue(4))) Then
@@ -513,7 +525,7 @@ Public Class CPatternGap3
                         atResults(nNumPatterns).afMeasurements(0) = 1
                         iMin = anNumBars(.nStartRec) - CInt(mafParamValue(2))
                         .sSlopeCode = CStr(Math.Min(iMin, 9))
-                        .nDirection = CPatternBase.enuSignalSign.Sell
+                        .nDirection = CPatternBase.enuSignalSign.enuShort
                         bErr = True
                     End If
                 Else
@@ -521,7 +533,7 @@ Public Class CPatternGap3
                     If CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 4 Then
                         .sPatternCode = "C"
                         atResults(nNumPatterns).afMeasurements(0) = 3
-                        .nDirection = CPatternBase.enuSignalSign.Sell
+                        .nDirection = CPatternBase.enuSignalSign.enuShort
                         .sSlopeCode = CStr(Math.Min(anNumBars(.nStartRec), 9))
                         bErr = True
                     End If
@@ -538,7 +550,7 @@ Public Class CPatternGap3
             atResults(nNumPatterns).afMeasurements(2) = afMACDHist(.nStartRec)
             ' These fields are written even when no type matched. Such a slot is not counted and
             ' gets overwritten.
-            .nType = CPatternBase.enuPatternType.Price
+            .nType = CPatternBase.enuPatternType.enuPatternFormed
             If bErr Then
                 ' The description comes from passing the key returned by AddResult back through
                 ' the code parser.
@@ -579,14 +591,14 @@ Public Class CPatternGap3
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.ShortTerm
+            .nTerm = enuTerm.enuTermShort
 
             Select Case nDirection
-                Case CPatternBase.enuSignalSign.Buy
+                Case CPatternBase.enuSignalSign.enuLong
                     ' This needs an up run of at least slot 3 bars. Slot 3 is also the exclusive
                     ' upper bound for measured gaps, so a run length long enough here is too long
                     ' for a measured gap.
-                    If anDir(.nStartRec) = enuDirection.Up And anNumBars(.nStartRec) >= mafParamValue(3) Then
+                    If anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBars(.nStartRec) >= mafParamValue(3) Then
                         'Exaustion gap
                         If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) < (oDP.Low(nGapRec) + oDP.High(nGapRec - 1)) / 2 Then
                             ' The close must be below the midpoint of Low(nGapRec) and
@@ -596,22 +608,22 @@ Public Class CPatternGap3
                             atResults(nNumPatterns).afMeasurements(0) = 2
                             iMin = anNumBars(.nStartRec) - CInt(mafParamValue(3))
                             .sSlopeCode = CStr(Math.Min(iMin, 9))
-                            .nDirection = CPatternBase.enuSignalSign.Sell
+                            .nDirection = CPatternBase.enuSignalSign.enuShort
                             bErr = True
                         End If
                     End If
 
-                Case CPatternBase.enuSignalSign.Sell
+                Case CPatternBase.enuSignalSign.enuShort
                     ' This mirrors the up case: the close must be above the midpoint of
                     ' High(nGapRec) and Low(nGapRec - 1).
-                    If anDir(.nStartRec) = enuDirection.Down And anNumBars(.nStartRec) >= mafParamValue(3) Then
+                    If anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBars(.nStartRec) >= mafParamValue(3) Then
                         'Exaustion gap
                         If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) > (oDP.High(nGapRec) + oDP.Low(nGapRec - 1)) / 2 Then
                             .sPatternCode = "E"
                             atResults(nNumPatterns).afMeasurements(0) = 2
                             iMin = anNumBars(.nStartRec) - CInt(mafParamValue(3))
                             .sSlopeCode = CStr(Math.Min(iMin, 9))
-                            .nDirection = CPatternBase.enuSignalSign.Buy
+                            .nDirection = CPatternBase.enuSignalSign.enuLong
                             bErr = True
                         End If
                     End If
@@ -622,7 +634,7 @@ Public Class CPatternGap3
             atResults(nNumPatterns).afMeasurements(1) = fGap
             .sTimeCode = CStr(CInt(Math.Min(Math.Max(afMACDHist(.nStartRec) * 10, -9), 9)))
             atResults(nNumPatterns).afMeasurements(2) = afMACDHist(.nStartRec)
-            .nType = CPatternBase.enuPatternType.Price
+            .nType = CPatternBase.enuPatternType.enuPatternFormed
             If bErr Then
                 sCode = modPatternUtils.AddResult(atPatternData, nNumPatterns, atResults, True)
                 atResults(nNumPatterns).sDescription = Me.PatternDescriptionFromCode(Me.GetPatternCodeFromKey(sCode))

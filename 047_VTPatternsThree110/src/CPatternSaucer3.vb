@@ -7,6 +7,18 @@ Imports ZenveLor
 Public Class CPatternSaucer3
     Inherits ZenveLor.CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Saucers", "SAU3", "Saucers (long) and rounded tops (short): a narrow band of closes after a move away from the 14-day average, with a parabola fitted over it.")
+        InitializeDisplaySettings(2, New String() {"Rounded Top", "Saucer"})
+        InitializeParameters(4, New String() {"Band Width (ATR)", "Minimum Length", "Maximum Length", "Lead-in Height (ATR)"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
+                             New Single() {3, 10, 100, 2})
+        mabParmIsEditable = New Boolean() {True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Length", "Pivot Position", "Anchor Distance"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     Private mabParmIsEditable() As Boolean
     Private mbSystemRun As Boolean
 
@@ -197,7 +209,7 @@ Public Class CPatternSaucer3
                                     Next
 
                                     If bPassed Then
-                                        Call AddPattern(atResults, nNumPatterns, adDates(nXSupport), adDates(nCurrEndRec), enuSignalSign.ssLong, nLength, nMaxPivotDistance, fStartHeight)
+                                        Call AddPattern(atResults, nNumPatterns, adDates(nXSupport), adDates(nCurrEndRec), enuSignalSign.enuLong, nLength, nMaxPivotDistance, fStartHeight)
                                     End If
 
                                     ' If it is not a saucer, it's not anything, so no need to look further
@@ -226,7 +238,7 @@ Public Class CPatternSaucer3
                                     Next
 
                                     If bPassed Then
-                                        Call AddPattern(atResults, nNumPatterns, adDates(nXResistance), adDates(nCurrEndRec), enuSignalSign.ssShort, nLength, nMaxPivotDistance, fStartHeight)
+                                        Call AddPattern(atResults, nNumPatterns, adDates(nXResistance), adDates(nCurrEndRec), enuSignalSign.enuShort, nLength, nMaxPivotDistance, fStartHeight)
                                     End If
                                     Exit For
                                 End If
@@ -263,7 +275,7 @@ Public Class CPatternSaucer3
             ReDim Preserve atPatterns(atResults.Length - 1)
             For Each tResult As ZenveLor.CPatternBase.TypePatternResult In atResults
                 With atPatterns(i)
-                    .nType = ZenveLor.CPatternBase.enuPatternType.Consolidation
+                    .nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed
                     ' Record indexes are recovered from the stored dates, because results keep
                     ' only dates.
                     .nStartRec = oDP.FindRecordByDate(tResult.dStartDate)
@@ -274,15 +286,15 @@ Public Class CPatternSaucer3
                     nLength = .nEndRec - .nStartRec
 
                     If nLength <= 16 Then
-                        .nTerm = ZenveLor.enuTerm.Short
+                        .nTerm = ZenveLor.enuTerm.enuTermShort
                     ElseIf nLength >= 33 Then
-                        .nTerm = ZenveLor.enuTerm.Long
+                        .nTerm = ZenveLor.enuTerm.enuTermLong
                     Else
-                        .nTerm = ZenveLor.enuTerm.Intermediate
+                        .nTerm = ZenveLor.enuTerm.enuTermMedium
                     End If
 
                     Dim sDirCode As String
-                    If .nDirection = enuSignalSign.ssLong Then
+                    If .nDirection = enuSignalSign.enuLong Then
                         sDirCode = "L"
                     Else
                         sDirCode = "S"
@@ -347,7 +359,7 @@ Public Class CPatternSaucer3
 
             afOpen = oDP.ArrOpen
             afClose = oDP.ArrClose
-            bIsLong = (tResult.nDirection = ZenveLor.CPatternBase.enuSignalSign.ssLong)
+            bIsLong = (tResult.nDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong)
             ' Column 1 holds the long line colour, style and width; column 0 holds the short ones.
             nArrayColumn = IIf(bIsLong, 1, 0)
 
@@ -438,16 +450,16 @@ Public Class CPatternSaucer3
         atResults(nNumPatterns).dEndDate = dEndDate
         atResults(nNumPatterns).dFormDate = dEndDate
         Dim nTerm As ZenveLor.enuTerm, sPatternKey As String, sDirCode As String
-        If nDirection = ZenveLor.CPatternBase.enuSignalSign.ssLong Then
-            atResults(nNumPatterns).nDirection = ZenveLor.CPatternBase.enuSignalSign.ssLong
+        If nDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong Then
+            atResults(nNumPatterns).nDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong
             atResults(nNumPatterns).sDescription = "Saucer"
             sDirCode = "L"
         Else
-            atResults(nNumPatterns).nDirection = ZenveLor.CPatternBase.enuSignalSign.ssShort
+            atResults(nNumPatterns).nDirection = ZenveLor.CPatternBase.enuSignalSign.enuShort
             atResults(nNumPatterns).sDescription = "Rounded Top"
             sDirCode = "S"
         End If
-        atResults(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.Consolidation
+        atResults(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed
         ' The order of the measurements is fixed: length, pivot position, anchor distance.
         ' FindAllPatterns reads them back by these indexes.
         atResults(nNumPatterns).afMeasurements(0) = nLength
@@ -457,18 +469,18 @@ Public Class CPatternSaucer3
         ' These term thresholds must match the ones in FindAllPatterns: 16 bars or fewer is Short,
         ' 33 or more is Long, and 20 is Intermediate.
         If nLength <= 16 Then
-            nTerm = ZenveLor.enuTerm.Short
+            nTerm = ZenveLor.enuTerm.enuTermShort
         ElseIf nLength >= 33 Then
-            nTerm = ZenveLor.enuTerm.Long
+            nTerm = ZenveLor.enuTerm.enuTermLong
         Else
-            nTerm = ZenveLor.enuTerm.Intermediate
+            nTerm = ZenveLor.enuTerm.enuTermMedium
         End If
         atResults(nNumPatterns).nTerm = nTerm
         ' The key parts are "S" plus the direction letter, length / 5 rounded, and the two
         ' discretized values joined. A length of 23 gives 4.6, which rounds to 5.
         sPatternKey = MakePatternKey(nTerm, "S" & sDirCode, CInt(nLength / 5), modPatternUtils.DiscretizeLength(fPivotPosition, 1) & modPatternUtils.DiscretizeLength(fAnchorDistance, 1))
         atResults(nNumPatterns).sPatternKey = sPatternKey
-        atResults(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.Consolidation
+        atResults(nNumPatterns).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed
         atResults(nNumPatterns).bCPRM3 = True
 
         nNumPatterns = nNumPatterns + 1

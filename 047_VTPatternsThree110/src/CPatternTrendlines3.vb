@@ -12,6 +12,18 @@ Imports VTPatternsThree110.modCommonPattern
 Public Class CPatternTrendlines3
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Trendlines", "TDL3", "Least-squares trend lines through price pivots: breaks, reversals, lines still forming and lines expired without a break.")
+        InitializeDisplaySettings(6, New String() {"Bearish Line", "Bullish Line", "Bearish Extension", "Bullish Extension", "Forming Line", "ATR Band"})
+        InitializeParameters(15, New String() {"Pivot Terms", "Find Reversals", "Minimum Points", "Minimum Length", "Maximum Length", "Minimum Distance Between Points", "Maximum Distance Between Points", "Minimum Angle", "Maximum Angle", "Method", "Draw ATR Band", "ATR Multiplier", "Distance Limit", "Line Fit R2", "Patterns"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum}, _
+                             New Single() {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreakOrBounce, 3, 10, 250, 2, 100, 0, 100000, enuMethod.enuMethodSearchForLines, 0, 1, 1, 0.9, modCommonPattern.enuPatterns.enuPatternsFormedAndFormingOnly})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(6, New String() {"Pivot Term", "Break Type", "Slope", "Length", "Correlation Coefficient", "Number of Pivots"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
 #Region "Support Types"
 
     ''' <summary>
@@ -523,7 +535,7 @@ Public Class CPatternTrendlines3
         ' nEXTENSION for extensions, and nFORMINGLINE otherwise.
         If oBlob.bIsExtension Then
             nLineType = CTrendline.SignToData(nDirection) + nEXTENSION
-        ElseIf nType = enuPatternType.Break_ Then
+        ElseIf nType = enuPatternType.enuPatternFormed Then
             nLineType = CTrendline.SignToData(nDirection)
         Else
             nLineType = nFORMINGLINE
@@ -728,7 +740,7 @@ Public Class CPatternTrendlines3
                 If tStruct.tKey.nStartRec >= 0 AndAlso _
                    tStruct.tKey.nEndRec >= 0 Then
 
-                    oTL.Type = enuPatternType.Forming
+                    oTL.Type = enuPatternType.enuPatternForming
                     oTL.DataSelection = oBlob.nDataSelection
                     oTL.StepDir = 1
                     oTL.IndexFoundAt = tStruct.nFormRec
@@ -900,7 +912,7 @@ Public Class CPatternTrendlines3
 
         sType = Nothing
 
-        If oTL.Type = enuPatternType.Break_ Then
+        If oTL.Type = enuPatternType.enuPatternFormed Then
             'Set pattern type for the break.
             If oTL.FoundBounce Then
                 sType = "TLR"
@@ -932,7 +944,7 @@ Public Class CPatternTrendlines3
                 End If
             End If
 
-        ElseIf oTL.Type = enuPatternType.Expired Then
+        ElseIf oTL.Type = enuPatternType.enuPatternExpired Then
             sType = "EXP"
             nDirection = 0
         Else
@@ -997,7 +1009,7 @@ Public Class CPatternTrendlines3
                     AddNewPattern(nNewPivotTerm, sType, sSlope, sNumPivots, sKey,
                                   PatternDescription(sKey), msName,
                                   tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec,
-                                  enuPatternType.Expired, 0, oBlob,
+                                  enuPatternType.enuPatternExpired, 0, oBlob,
                                   abEncoded, slPatternData, oTLData.oDP,
                                   afExtendedMeas, mnPatternsToReturn, nMinGap, nMaxGap)
                 End If
@@ -1093,7 +1105,7 @@ Public Class CPatternTrendlines3
             If tStruct.oBlob IsNot Nothing Then
 
                 bError = bError Or DirectCast(tStruct.oBlob, CBlob).bHasError
-                If tStruct.tKey.nType = enuPatternType.Forming Then
+                If tStruct.tKey.nType = enuPatternType.enuPatternForming Then
                     If Not slFormingData.Contains(tStruct.tKey) Then
                         'Add new value.
                         slFormingData.Add(tStruct.tKey, tStruct)

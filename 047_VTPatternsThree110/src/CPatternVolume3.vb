@@ -3,6 +3,18 @@ Imports ZenveLor.CPatternBase
 Imports ZenveLor.CIndicatorLibBase
 Public Class CPatternVolume3
     Inherits ZenveLor.CPatternBase
+
+    Public Sub New()
+        InitializeDescription("Volume", "VOL3", "Volume spikes within a band around the average volume, followed by a breakout, after long (climax) or short (trend) MACD histogram runs.")
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeParameters(7, New String() {"Volume Type", "Climax Run", "Trend Run", "Breakout Offset", "Volume Average Length", "Minimum Volume Factor", "Maximum Volume Factor"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {enuVolumeType.All, 10, 3, 1, 20, 1.5, 10})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(3, New String() {"Volume Type", "MACD Histogram", "Volume Ratio"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
     ''' <summary>
     ''' Compared against CInt of parameter 0 to filter out climax or trend signals.
     ''' </summary>
@@ -121,7 +133,7 @@ Public Class CPatternVolume3
                 ' anNumBars counts consecutive bars with the same histogram sign and resets to 0
                 ' on a flip. The counter and count must be set before nAvgVol is read, because p3
                 ' can be 0 and then nAvgVol is i - 1.
-                anCounter(i) = IIf(afMACDHist(i) > 0, enuDirection.directionUp, enuDirection.directionDown)
+                anCounter(i) = IIf(afMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
                 If i > 0 Then
                     anNumBars(i) = anNumBars(i - 1) + 1
                     If anCounter(i - 1) <> anCounter(i) Then anNumBars(i) = 0
@@ -145,21 +157,21 @@ Public Class CPatternVolume3
                     ' per bar. A higher high after a down run of at least parameter 1 bars is a
                     ' bullish climax. After an up run of at least parameter 2 bars it is a bullish
                     ' trend. Lows mirror this for bearish signals.
-                    If anCounter(nAvgVol) = enuDirection.directionDown And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
+                    If anCounter(nAvgVol) = enuDirection.enuDirectionDown And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
                         'Выявляем Climax
-                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.signInBull, avgVol, afMACDHist, anNumBars, True)
+                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.enuLong, avgVol, afMACDHist, anNumBars, True)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionUp And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionUp And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
                         'Выявляем Trend
-                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.signInBull, avgVol, afMACDHist, anNumBars, False)
+                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.enuLong, avgVol, afMACDHist, anNumBars, False)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionUp And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionUp And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
                         'Выявляем Climax
-                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.signInBear, avgVol, afMACDHist, anNumBars, True)
+                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.enuShort, avgVol, afMACDHist, anNumBars, True)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionDown And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionDown And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
                         'Выявляем Trend
-                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.signInBear, avgVol, afMACDHist, anNumBars, False)
+                        AddPattern(atPatternData, atResults, nNumPatterns, oDP, i, enuSignalSign.enuShort, avgVol, afMACDHist, anNumBars, False)
                         nNumPatterns += 1
                     End If
                 End If
@@ -196,7 +208,7 @@ Public Class CPatternVolume3
             Dim avgVol As Single
             Dim i As Integer
             For i = CInt(mafParamValue(4)) + CInt(mafParamValue(3)) + 3 To oDP.NumRec - 1
-                anCounter(i) = IIf(afMACDHist(i) > 0, enuDirection.directionUp, enuDirection.directionDown)
+                anCounter(i) = IIf(afMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
                 If i > 0 Then
                     anNumBars(i) = anNumBars(i - 1) + 1
                     If anCounter(i - 1) <> anCounter(i) Then anNumBars(i) = 0
@@ -209,21 +221,21 @@ Public Class CPatternVolume3
                 If afVolume(nAvgVol) > mafParamValue(5) * arrMeasurement(nAvgVol) And afVolume(nAvgVol) < mafParamValue(6) * arrMeasurement(nAvgVol) And _
                    arrMovingAverageVolume(nAvgVol - 2) < arrMovingAverageVolume(nAvgVol - 1) And arrMovingAverageVolume(nAvgVol - 1) < arrMovingAverageVolume(nAvgVol) And arrMovingAverageVolume(nAvgVol + 1) > arrMovingAverageVolume(i) Then
                     avgVol = (afVolume(nAvgVol) - arrMeasurement(nAvgVol)) / arrMeasurement(nAvgVol)
-                    If anCounter(nAvgVol) = enuDirection.directionDown And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
+                    If anCounter(nAvgVol) = enuDirection.enuDirectionDown And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
                         'Выявляем Climax
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.signInBull, avgVol, afMACDHist, anNumBars, True)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.enuLong, avgVol, afMACDHist, anNumBars, True)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionUp And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionUp And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.High(i) > oDP.High(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
                         'Выявляем Trend
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.signInBull, avgVol, afMACDHist, anNumBars, False)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.enuLong, avgVol, afMACDHist, anNumBars, False)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionUp And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionUp And anNumBars(nAvgVol) >= mafParamValue(1) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.TrendOnly Then
                         'Выявляем Climax
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.signInBear, avgVol, afMACDHist, anNumBars, True)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.enuShort, avgVol, afMACDHist, anNumBars, True)
                         nNumPatterns += 1
-                    ElseIf anCounter(nAvgVol) = enuDirection.directionDown And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
+                    ElseIf anCounter(nAvgVol) = enuDirection.enuDirectionDown And anNumBars(nAvgVol) >= mafParamValue(2) And oDP.Low(i) < oDP.Low(nAvgVol) And CInt(mafParamValue(0)) <> enuVolumeType.ClimaxOnly Then
                         'Выявляем Trend
-                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.signInBear, avgVol, afMACDHist, anNumBars, False)
+                        AddPattern(atPatternData, Nothing, nNumPatterns, oDP, i, enuSignalSign.enuShort, avgVol, afMACDHist, anNumBars, False)
                         nNumPatterns += 1
                     End If
                 End If
@@ -251,7 +263,7 @@ Public Class CPatternVolume3
             For n = 0 To O.Length - 1
                 With O(n)
                     ' Bullish patterns use colour slot 1 and bearish patterns use slot 0.
-                    lDirection = IIf(.nDirection = enuSignalSign.signInBull, 1, 0)
+                    lDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
                     GetExtremes(oDP, .nStartRec, .nEndRec, fMaxPrice, fMinPrice, lEndIndex, lStartIndex)
                     oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fMinPrice, fMaxPrice, manLineColor(lDirection), manLineStyle(0), manLineWidth(0))
                     ' The volume is drawn as two segments that meet two bars before the end bar.
@@ -276,7 +288,7 @@ Public Class CPatternVolume3
             End If
             ' Only the direction is taken from tResult. The drawn span comes from nStartRec and
             ' nEndRec.
-            lDirection = IIf(tResult.nDirection = enuSignalSign.signInBull, 1, 0)
+            lDirection = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
             GetExtremes(oDP, nStartRec, nEndRec, fMaxPrice, fMinPrice, lEndIndex, lStartIndex)
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, fMinPrice, fMaxPrice, manLineColor(lDirection), manLineStyle(0), manLineWidth(0))
             oPlot.PlotVolumeLine(nStartRec, oDP.Volume(nStartRec), nEndRec - 2, oDP.Volume(nEndRec - 2), manLineColor(lDirection), manLineStyle(0), manLineWidth(0))
@@ -305,7 +317,7 @@ Public Class CPatternVolume3
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.KeyPoint
+            .nTerm = enuTerm.enuTermMedium
             .nDirection = nDirection
             .sPatternCode = IIf(bClimax = True, "C", "T")
             nIndex = nBrokeRec - CInt(mafParamValue(3)) - 1
@@ -323,7 +335,7 @@ Public Class CPatternVolume3
             ' 9. For example, 0.5 / 1.5 rounds to "0".
             .sTimeCode = CStr(Math.Min(CInt(fVolume / mafParamValue(5)), 9))
             atResults(nNumPatterns).afMeasurements(2) = (fVolume)
-            .nType = enuPatternType.TimeAndPriceBarBased
+            .nType = enuPatternType.enuPatternFormed
             sKey = AddResult(atPatternData, nNumPatterns, atResults, True)
             ' The description comes from a round trip through the key that AddResult builds, so it
             ' depends on that key still carrying the code.

@@ -8,6 +8,18 @@ Imports ZenveLor
 Public Class CPatternHeadShoulders
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Head and Shoulders", "HNS", "Head and shoulders tops and inverse bottoms from pivot highs and lows, with vertical, equal-height and equal-proportion variants, confirmed across the neckline.")
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish Neckline", "Bearish Neckline"})
+        InitializeParameters(7, New String() {"Variances", "Head Ratio", "Maximum Neckline Slope", "Anchor", "Pivot Width", "Width", "Neckline Confirmation"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {7, 25, 2, 3, 3, 14, 1})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(2, New String() {"Pivot Sense", "Length"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     Const HEAD_SHOULDERS As String = "Head and Shoulders"
 
     'Reliability Parameters
@@ -256,13 +268,13 @@ Public Class CPatternHeadShoulders
             For Each tResult In uPatternResults
 
                 With atPatternData(nIndex)
-                    .nType = enuPatternType.BarChart
+                    .nType = enuPatternType.enuPatternFormed
                     .nStartRec = oDP.FindRecordByDate(tResult.dStartDate)
                     .dStartDate = tResult.dStartDate
                     .nEndRec = oDP.FindRecordByDate(tResult.dEndDate)
                     .dEndDate = tResult.dEndDate
                     .nDirection = tResult.nDirection
-                    .nTerm = enuTerm.Intermediate
+                    .nTerm = enuTerm.enuTermMedium
                 End With
 
                 atPatternData(nIndex).sPatternCode = GetPatternCodeFromKey(tResult.sPatternKey)
@@ -422,47 +434,47 @@ Public Class CPatternHeadShoulders
                         ' IIf evaluates both branches, so the high and low pivot arrays must both
                         ' hold every index used here. Colour slot 1 is for bullish patterns and 2
                         ' for bearish ones.
-                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(0), alPivH(0)))
+                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(0), alPivH(0)))
                         alHiPivots(1) = nRec
-                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(0), afPivH(0)))
+                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(0), afPivH(0)))
                         afHiPivots(1) = adClose(nRec)
-                        nColorIndex = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 2))
+                        nColorIndex = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 2))
                         ' First segment joins the latest shoulder pivot to the confirming close.
                         ' The following segments join the pivot chain back to the first shoulder.
                         oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
-                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(1), alPivH(1)))
-                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(0), alPivL(0)))
-                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(1), afPivH(1)))
-                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(0), afPivL(0)))
+                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(1), alPivH(1)))
+                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(0), alPivL(0)))
+                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(1), afPivH(1)))
+                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(0), afPivL(0)))
                         oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
-                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(0), alPivL(0)))
-                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(0), alPivH(0)))
-                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(0), afPivL(0)))
-                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(0), afPivH(0)))
+                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(0), alPivL(0)))
+                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(0), alPivH(0)))
+                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(0), afPivL(0)))
+                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(0), afPivH(0)))
                         oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
-                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(2), alPivH(2)))
-                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(1), alPivL(1)))
-                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(2), afPivH(2)))
-                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(1), afPivL(1)))
+                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(2), alPivH(2)))
+                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(1), alPivL(1)))
+                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(2), afPivH(2)))
+                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(1), afPivL(1)))
                         oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
-                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(1), alPivL(1)))
-                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(1), alPivH(1)))
-                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(1), afPivL(1)))
-                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(1), afPivH(1)))
+                        alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(1), alPivL(1)))
+                        alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(1), alPivH(1)))
+                        afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(1), afPivL(1)))
+                        afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(1), afPivH(1)))
                         oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
                         ' nRelStartRec is used as a pivot index, so it must fall below the pivot
                         ' array length.
                         If nRelStartRec < alPivH.Length Then
 
-                            alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(nRelStartRec), alPivL(nRelStartRec)))
-                            alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivL(2), alPivH(2)))
-                            afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(nRelStartRec), afPivL(nRelStartRec)))
-                            afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivL(2), afPivH(2)))
+                            alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(nRelStartRec), alPivL(nRelStartRec)))
+                            alHiPivots(1) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivL(2), alPivH(2)))
+                            afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(nRelStartRec), afPivL(nRelStartRec)))
+                            afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivL(2), afPivH(2)))
                             oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(nColorIndex), manLineStyle(nColorIndex), manLineWidth(nColorIndex))
 
                         End If
@@ -474,10 +486,10 @@ Public Class CPatternHeadShoulders
                             fSlopeL = (afPivL(0) - afPivL(1)) / (alPivL(0) - alPivL(1)) / adATR(nRec)
                             fZigLLast = fSlopeL * (nRec - alPivL(1)) * adATR(nRec) + afPivL(1)
 
-                            alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, alPivH(1), alPivL(1)))
+                            alHiPivots(0) = CInt(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, alPivH(1), alPivL(1)))
                             alHiPivots(1) = nRec
-                            afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, afPivH(1), afPivL(1)))
-                            afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, fZigHLast, fZigLLast))
+                            afHiPivots(0) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, afPivH(1), afPivL(1)))
+                            afHiPivots(1) = CSng(IIf(tResult.nDirection = CPatternBase.enuSignalSign.enuLong, fZigHLast, fZigLLast))
                             oPlot.PlotPricePolyLine(alHiPivots, afHiPivots, 2, manLineColor(0), manLineStyle(0), manLineWidth(0))
                         End If
 
@@ -592,7 +604,7 @@ Public Class CPatternHeadShoulders
 
                     ' The recorded length is the bar count from the head to the latest shoulder;
                     ' it becomes measurement 1 and, divided by 5, the time code in the key.
-                    AddPattern(atResults, nPatterns, adDate(nPrevPivotH), adDate(nIndex), CPatternBase.enuSignalSign.Bullish, fPivotSense, alLowPivots(0) - alLowPivots(1))
+                    AddPattern(atResults, nPatterns, adDate(nPrevPivotH), adDate(nIndex), CPatternBase.enuSignalSign.enuLong, fPivotSense, alLowPivots(0) - alLowPivots(1))
                 End If
 
 
@@ -632,7 +644,7 @@ Public Class CPatternHeadShoulders
                     'then don't look for more patterns
                     bValidZig = False
 
-                    AddPattern(atResults, nPatterns, adDate(nPrevPivotL), adDate(nIndex), CPatternBase.enuSignalSign.Bearish, fPivotSense, alHighPivots(0) - alHighPivots(1))
+                    AddPattern(atResults, nPatterns, adDate(nPrevPivotL), adDate(nIndex), CPatternBase.enuSignalSign.enuShort, fPivotSense, alHighPivots(0) - alHighPivots(1))
 
                 End If
             End If
@@ -659,12 +671,12 @@ Public Class CPatternHeadShoulders
             .dEndDate = dEndDate
             .dFormDate = dEndDate
             .nDirection = nDirection
-            .nType = enuPatternType.BarChart
+            .nType = enuPatternType.enuPatternFormed
 
             .afMeasurements(0) = fPivotSense
             .afMeasurements(1) = nLength
 
-            Dim nTerm As enuTerm = enuTerm.Intermediate
+            Dim nTerm As enuTerm = enuTerm.enuTermMedium
             .nTerm = nTerm
 
             ' Must match the code listed by GetAllPatternCodes and decoded by

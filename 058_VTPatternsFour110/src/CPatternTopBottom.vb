@@ -12,6 +12,18 @@ Imports ZenveLor
 Public Class CPatternTopBottom
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Tops and Bottoms", "TBM", "Double and triple tops and bottoms from pivot highs and lows, anchored by a prior move and confirmed when price crosses the middle peak or trough.")
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
+        InitializeParameters(7, New String() {"Pattern Types", "W Sense", "Symmetry Percent", "Anchor Percent", "Pivot Sense", "Width", "Peak Cross"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {7, 33, 10, 5, 2, 14, 1})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(2, New String() {"Pivot Sense", "Length"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
+
     Public Enum enuTopBottomType
         enuBoth = 0
         enuDouble = 1
@@ -325,13 +337,13 @@ Public Class CPatternTopBottom
             For Each tResult In tAllResults
 
                 ' fill the structure
-                tData(nNumResults).nType = enuPatternType.TWO_OBJECTS        ' Type doesn't change if autoextend is on
+                tData(nNumResults).nType = enuPatternType.enuPatternFormed        ' Type doesn't change if autoextend is on
                 tData(nNumResults).nStartRec = oDP.FindRecordByDate(tResult.dStartDate) ' retrieve start record of pattern
                 tData(nNumResults).dStartDate = tResult.dStartDate          ' Copy over start date
                 tData(nNumResults).nEndRec = oDP.FindRecordByDate(tResult.dEndDate)     ' retrieve end record of pattern
                 tData(nNumResults).dEndDate = tResult.dEndDate              ' Copy over end date
                 tData(nNumResults).nDirection = tResult.nDirection                ' Copy over direction
-                tData(nNumResults).nTerm = enuTerm.I_MEDIUM               ' Default
+                tData(nNumResults).nTerm = enuTerm.enuTermMedium               ' Default
 
 
                 ' now for pattern specific data
@@ -501,25 +513,25 @@ Public Class CPatternTopBottom
                     ' drawn.
                     If nLoop = oDP.FindRecordByDate(tResult.dEndDate) Then  'select record on chart...since pivot may have left-spanned it
                         'for each of the pivots, we plot from the absolute low (high)
-                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotCount(0), nPivotTime(0)))
+                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(0), nPivotTime(0)))
                         afSeg_X_Values(1) = nLoop
-                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afPivotData(0), afFiltered(0)))
+                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(0), afFiltered(0)))
                         afSeg_Y_Values(1) = afClose(nLoop)
                         'select appropriate plotting style
-                        nLineType = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, 1, 2))
+                        nLineType = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 2))
                         'do the plotting
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
                         'offset the first pivot by 1
-                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotCount(1), nPivotTime(1)))
-                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotTime(0), nPivotCount(0)))
-                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afPivotData(1), afFiltered(1)))
-                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afFiltered(0), afPivotData(0)))
+                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(1), nPivotTime(1)))
+                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(0), nPivotCount(0)))
+                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(1), afFiltered(1)))
+                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(0), afPivotData(0)))
                         'replot
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
-                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotTime(0), nPivotCount(0)))
-                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotCount(0), nPivotTime(0)))
-                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afFiltered(0), afPivotData(0)))
-                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afPivotData(0), afFiltered(0)))
+                        afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(0), nPivotCount(0)))
+                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(0), nPivotTime(0)))
+                        afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(0), afPivotData(0)))
+                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(0), afFiltered(0)))
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
                         If tResult.sDescription = DOUBLE_BOTTOM OrElse tResult.sDescription = DOUBLE_TOP Then
                             afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(nFirstDataPoint), nPivotCount(nFirstDataPoint)))
@@ -528,8 +540,8 @@ Public Class CPatternTopBottom
                             afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1))) 'second occurence in the array
                             afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1))) 'value for second pivot
                         End If
-                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotCount(1), nPivotTime(1)))
-                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afPivotData(1), afFiltered(1)))
+                        afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(1), nPivotTime(1)))
+                        afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(1), afFiltered(1)))
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
                         If tResult.sDescription = TRIPLE_BOTTOM OrElse tResult.sDescription = TRIPLE_TOP Then
@@ -552,12 +564,12 @@ Public Class CPatternTopBottom
                         End If
                         If bPeakCross Then
                             'draw an anchor
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, nPivotTime(0), nPivotCount(0)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(0), nPivotCount(0)))
                             ' Both Y values are equal, so the anchor is a horizontal line from the
                             ' last pivot to the current bar at that pivot's price.
                             afSeg_X_Values(1) = nLoop
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afFiltered(0), afPivotData(0)))
-                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.LONG_RESULT, afFiltered(0), afPivotData(0)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(0), afPivotData(0)))
+                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(0), afPivotData(0)))
                             oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(0), manLineStyle(0), manLineWidth(0))
                         End If
 
@@ -801,10 +813,10 @@ Public Class CPatternTopBottom
         atResults(nNumPatterns).dEndDate = dEndDate
         atResults(nNumPatterns).dFormDate = dEndDate
         atResults(nNumPatterns).nDirection = nDirection
-        atResults(nNumPatterns).nType = enuPatternType.TWO_OBJECTS
+        atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
         atResults(nNumPatterns).afMeasurements(0) = fPivotSense
         atResults(nNumPatterns).afMeasurements(1) = nLength
-        Dim nPatternTerm As enuTerm = enuTerm.I_MEDIUM
+        Dim nPatternTerm As enuTerm = enuTerm.enuTermMedium
         atResults(nNumPatterns).nTerm = nPatternTerm
         atResults(nNumPatterns).sDescription = sDescription
         ' The key carries the term, the code, the pivot sensitivity text and the length divided by

@@ -3,6 +3,18 @@ Imports ZenveLor
 
 Public Class CPatternCupHandle
     Inherits CPatternBase
+
+    Public Sub New()
+        InitializeDescription("Cup and Handle", "CUP", "A rounded cup between two lips of about equal height, then a short handle that stays within the cup before price breaks out above the right lip.")
+        InitializeDisplaySettings(1, New String() {"Cup and Handle"})
+        InitializeParameters(5, New String() {"Band Width (ATR)", "Cup Bottom Length", "Maximum Cup Length", "Minimum Handle Length", "Maximum Handle Length"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {3, 10, 100, 3, 15})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True}
+        InitializeSystemMeasurements(2, New String() {"Length", "Pivot Position"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+        CPRM3 = True
+    End Sub
     Private mabParmIsEditable() As Boolean
     Private mbSystemRun As Boolean
 
@@ -227,7 +239,7 @@ Public Class CPatternCupHandle
                                             ' MINHANDLEPERIODS after j. It is recorded with start
                                             ' i, form j and end at that bar.
                                             If (lTempNumRec - j) >= CInt(Me.ParameterValue(3)) Then
-                                                Call AddPattern(atResults, lNumAdded, dStartDates(i), dStartDates(j), dStartDates(lTempNumRec), enuSignalSign.nssBullish, lNumRec, lUpperHeight)
+                                                Call AddPattern(atResults, lNumAdded, dStartDates(i), dStartDates(j), dStartDates(lTempNumRec), enuSignalSign.enuLong, lNumRec, lUpperHeight)
                                                 ' Moving j to the breakout bar makes the outer scan
                                                 ' continue after it once the inner loops finish.
                                                 j = lTempNumRec
@@ -286,7 +298,7 @@ Public Class CPatternCupHandle
             For Each tResult In atResults
                 With atAllPatterns(nTempStorage)
                     '  patterns type...
-                    .nType = enuPatternType.nptPatternBottom
+                    .nType = enuPatternType.enuPatternFormed
 
                     '   beginning and end of entire pattern record...
                     .nStartRec = oDP.FindRecordByDate(tResult.dStartDate)
@@ -298,7 +310,7 @@ Public Class CPatternCupHandle
                     .nDirection = tResult.nDirection
 
                     '   default the term and list applicable codes for each pattern...
-                    .nTerm = enuTerm.nTermST
+                    .nTerm = enuTerm.enuTermShort
                     atAllPatterns(nTempStorage).sPatternCode = "CUP"
                     ' These two codes must be built the same way as the key in AddPattern: length
                     ' / 5 through CInt, and pivot position through DiscretizeLength. Otherwise
@@ -426,7 +438,7 @@ Public Class CPatternCupHandle
             afClose = oDP.ArrClose()
 
             '  set up some working variables here...
-            bBearish = (tResult.nDirection = enuSignalSign.nssBullish)
+            bBearish = (tResult.nDirection = enuSignalSign.enuLong)
             nDir = IIf(bBearish, 1, 0)
 
             'find the pivot record of the form date...
@@ -533,9 +545,9 @@ Public Class CPatternCupHandle
         atResults(nNumPatterns).dStartDate = dStartDate
         atResults(nNumPatterns).dEndDate = dEndDate
         atResults(nNumPatterns).dFormDate = dFormDate
-        atResults(nNumPatterns).nDirection = enuSignalSign.nssBullish
+        atResults(nNumPatterns).nDirection = enuSignalSign.enuLong
         atResults(nNumPatterns).sDescription = "Cup and Handle"
-        atResults(nNumPatterns).nType = enuPatternType.nptPatternBottom
+        atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
         '  record the measurements...
         '   note...some additional manipulations are usually done to prepare the values for
         '   return....refer to a pattern that is already included in the evaluator for guidance
@@ -544,7 +556,7 @@ Public Class CPatternCupHandle
         atResults(nNumPatterns).afMeasurements(1) = fPivotPosition
 
         '   record the key for the pattern...
-        Dim nTerm As enuTerm = enuTerm.nTermST
+        Dim nTerm As enuTerm = enuTerm.enuTermShort
         Dim sKey As String
 
         ' Keep in step with the slope and time codes built in FindAllPatterns.
@@ -552,7 +564,7 @@ Public Class CPatternCupHandle
         atResults(nNumPatterns).sPatternKey = sKey
 
         '   set CPRM3 flag...
-        atResults(nNumPatterns).nType = enuPatternType.nptPatternBottom
+        atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
         atResults(nNumPatterns).bCPRM3 = True
 
         ' nNumPatterns is the index of the next free slot and must equal the array's length on

@@ -34,7 +34,7 @@ Friend Class CTradePeriod
 	''' </summary>
 	Public Sub New()
 		' Initialization
-		mnCalculatedTimeZone = enuNSTimeZone.NoTimeZone
+		mnCalculatedTimeZone = enuNSTimeZone.enuTZInvalid
 	End Sub
 	
 	Public Property Symbol() As String
@@ -173,8 +173,8 @@ Friend Class CTradePeriod
 		' TimeZone must be set first. Times are given in local time and stored in the
 		' instrument's zone. Appending does not re-sort, so add sessions in weekly order for
 		' ProcessSessions and the session search.
-		madSessionOpen(mnNumSessions - 1) = goTZManager.ConvertDate(dOpen, enuNSTimeZone.LocalTime, moTimeZone.Id, False)
-		madSessionClose(mnNumSessions - 1) = goTZManager.ConvertDate(dClose, enuNSTimeZone.LocalTime, moTimeZone.Id, False)
+		madSessionOpen(mnNumSessions - 1) = goTZManager.ConvertDate(dOpen, enuNSTimeZone.enuTZSystem, moTimeZone.Id, False)
+		madSessionClose(mnNumSessions - 1) = goTZManager.ConvertDate(dClose, enuNSTimeZone.enuTZSystem, moTimeZone.Id, False)
 	End Sub
 	
 	Public Sub SetSessions(ByVal nNumSessions As Integer, ByVal adOpen() As Date, ByVal adClose() As Date)
@@ -216,8 +216,8 @@ Friend Class CTradePeriod
 		ReDim Preserve madHolidayEnd(mnNumHolidays - 1)
 		' Holidays are converted into the instrument's zone and then passed through FixDate,
 		' just as IsHoliday treats the dates it tests.
-		dStart = goTZManager.ConvertDate(dStart, enuNSTimeZone.LocalTime, moTimeZone.Id, False)
-		dEnd = goTZManager.ConvertDate(dEnd, enuNSTimeZone.LocalTime, moTimeZone.Id, False)
+		dStart = goTZManager.ConvertDate(dStart, enuNSTimeZone.enuTZSystem, moTimeZone.Id, False)
+		dEnd = goTZManager.ConvertDate(dEnd, enuNSTimeZone.enuTZSystem, moTimeZone.Id, False)
 		madHolidayStart(mnNumHolidays - 1) = FixDate(dStart)
 		madHolidayEnd(mnNumHolidays - 1) = FixDate(dEnd)
 	End Sub
@@ -286,17 +286,17 @@ Friend Class CTradePeriod
 			
 			' See if this session is part of a weekend day.
 			Select Case mnDailyBarsInWeekend
-				' For bothDays and any unlisted value, a session is skipped when both of its
-				' ends fall on Saturday or Sunday. sundayOnly and saturdayOnly skip only
-				' sessions lying wholly on that one day. neitherDay skips none. Skipped
+				' With no weekend daily bars, and any unlisted value, a session is skipped when
+				' both of its ends fall on Saturday or Sunday. Daily bars on one weekend day skip
+				' only sessions lying wholly on the other. Both days skip none. Skipped
 				' sessions remain in the intraday list.
-				Case enuDailyBarsInWeekend.bothDays
+				Case enuDailyBarsInWeekend.enuNoDailyBarsInWeekend
 					bSkip = ((nOpen = vbSunday) Or (nOpen = vbSaturday)) And ((nClose = vbSunday) Or (nClose = vbSaturday))
-				Case enuDailyBarsInWeekend.sundayOnly
+				Case enuDailyBarsInWeekend.enuDailyBarsSaturday
 					bSkip = (nOpen = vbSunday) And (nClose = vbSunday)
-				Case enuDailyBarsInWeekend.saturdayOnly
+				Case enuDailyBarsInWeekend.enuDailyBarsSunday
 					bSkip = (nOpen = vbSaturday) And (nClose = vbSaturday)
-				Case enuDailyBarsInWeekend.neitherDay
+				Case enuDailyBarsInWeekend.enuDailyBarsBothSundaySaturday
 					bSkip = False
 				Case Else
 					bSkip = ((nOpen = vbSunday) Or (nOpen = vbSaturday)) And ((nClose = vbSunday) Or (nClose = vbSaturday))
@@ -410,7 +410,7 @@ Friend Class CTradePeriod
 		nCount = nCompression
 		
 		Select Case nPeriodicity
-			Case enuPeriodicity.IntradayBars
+			Case enuPeriodicity.enuPeriodMinutes
 				' Before the week's first open, the bar is the last bar of the previous week's
 				' last session.
 				If oDateZero < madSessionOpen(0) Then
@@ -432,7 +432,7 @@ Friend Class CTradePeriod
 					End If
 				End If
 				
-			Case enuPeriodicity.DailyBars
+			Case enuPeriodicity.enuPeriodDaily
 				nSession = mnNumDailySessions - 1
 				
 				Do While nSession >= 0
@@ -467,7 +467,7 @@ Friend Class CTradePeriod
 						
 						' Going back one day before snapping reaches the previous daily bar.
 						' With compression 1, this call never loops or recurses further.
-						dDaysLater = MakeTradeDate(dDaysLater.AddDays(-1), enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dDaysLater = MakeTradeDate(dDaysLater.AddDays(-1), enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 						
 						If (bIgnoreHolidays OrElse Not IsHoliday(dDaysLater)) Then
 							nCount = nCount - 1
@@ -475,18 +475,18 @@ Friend Class CTradePeriod
 					Loop 
 					
 				End If
-			Case enuPeriodicity.WeeklyBars
+			Case enuPeriodicity.enuPeriodWeekly
 				' A weekly bar's date is the week's first daily open. A time before that open
 				' is moved back by 7 days times the compression.
 				If (oDateZero < madDailySessionOpen(0)) Then
 					dGround = dGround.AddDays(-7 * nCompression)
 				End If
 				dDaysLater = madDailySessionOpen(0).AddTicks(dGround.Ticks)
-			Case enuPeriodicity.MonthBars
+			Case enuPeriodicity.enuPeriodMonthly
 				' A month bar's date is the first daily bar of the month, counted back
 				' compression - 1 further months. Each step goes one second before the current
 				' bar to reach the previous daily bar.
-				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 				bAdjusted = False
 				
 				Do
@@ -494,7 +494,7 @@ Friend Class CTradePeriod
 					
 					Do
 						dFirst = dDaysLater
-						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 						' Past the 3rd, the walk jumps straight to the 3rd at the same time of
 						' day. This keeps it to a few steps per month instead of one per
 						' trading day. The jumped date need not be a trading bar.
@@ -513,14 +513,14 @@ Friend Class CTradePeriod
 				' taken instead.
 				If bAdjusted Then
 					dDaysLater = dFirst
-					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					If dFirst.Month <> dDaysLater.Month Then
-						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					End If
 				End If
 				dDaysLater = dFirst
-			Case enuPeriodicity.QuarterBars
-				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+			Case enuPeriodicity.enuPeriodQuarterly
+				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 				bAdjusted = False
 				
 				Do
@@ -528,7 +528,7 @@ Friend Class CTradePeriod
 					
 					Do
 						dFirst = dDaysLater
-						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 						' This is the same jump as for month bars. The loop ends when the
 						' quarter changes.
 						If dDaysLater.Day > 3 Then
@@ -542,14 +542,14 @@ Friend Class CTradePeriod
 				
 				If bAdjusted Then
 					dDaysLater = dFirst
-					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					If Quarter(dFirst) <> Quarter(dDaysLater) Then
-						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					End If
 				End If
 				dDaysLater = dFirst
-			Case enuPeriodicity.YearBars
-				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+			Case enuPeriodicity.enuPeriodYearly
+				dDaysLater = MakeTradeDate(dDate, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 				bAdjusted = False
 				
 				Do
@@ -557,7 +557,7 @@ Friend Class CTradePeriod
 					
 					Do
 						dFirst = dDaysLater
-						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dDaysLater = MakeTradeDate(dDaysLater.Subtract(DATE_SECOND), enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 						If dDaysLater.Day > 3 Then
 							dDaysLater = DateSerial(Year(dDaysLater), Month(dDaysLater), 3).Add(dDaysLater.TimeOfDay)
 							bAdjusted = True
@@ -575,9 +575,9 @@ Friend Class CTradePeriod
 				
 				If bAdjusted Then
 					dDaysLater = dFirst
-					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+					dFirst = MakeTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					If dFirst.Year <> dDaysLater.Year Then
-						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dFirst = MakeNextTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					End If
 				End If
 				dDaysLater = dFirst
@@ -612,7 +612,7 @@ Friend Class CTradePeriod
 		
 		Select Case nPeriodicity
 			
-			Case enuPeriodicity.IntradayBars
+			Case enuPeriodicity.enuPeriodMinutes
 				bDMH = False
 				' A time at or past the week's last close, within DATE_EPSILON, moves to the
 				' first open of the next week.
@@ -644,7 +644,7 @@ Friend Class CTradePeriod
 						dDaysLater = dGround.AddTicks(madSessionOpen(nSession + 1).Ticks)
 					End If
 				End If
-			Case enuPeriodicity.DailyBars
+			Case enuPeriodicity.enuPeriodDaily
 				nSession = 0
 				
 				Do While nSession <= mnNumDailySessions - 1
@@ -671,19 +671,19 @@ Friend Class CTradePeriod
 					End If
 					
 					Do While nCount > 1
-						dDaysLater = MakeNextTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+						dDaysLater = MakeNextTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 						If (bIgnoreHolidays OrElse Not IsHoliday(dDaysLater)) Then
 							nCount = nCount - 1
 						End If
 					Loop 
 				End If
 				
-			Case enuPeriodicity.WeeklyBars
+			Case enuPeriodicity.enuPeriodWeekly
 				' This always moves a whole compression of weeks, wherever in the week dDate
 				' falls.
 				dGround = dGround.AddDays(7 * nCompression)
 				dDaysLater = madDailySessionOpen(0).AddTicks(dGround.Ticks)
-			Case enuPeriodicity.MonthBars
+			Case enuPeriodicity.enuPeriodMonthly
 				Do
 					' Month steps are calendar-based from dDate. Each step goes to the 1st of
 					' the next month, moved forward to a daily bar when the 1st is not one.
@@ -697,14 +697,14 @@ Friend Class CTradePeriod
 						nMonth = nMonth + 1
 					End If
 					dNext = DateSerial(nYear, nMonth, 1)
-					If dNext <> MakeTradeDate(dNext, enuPeriodicity.DailyBars, 1, bIgnoreHolidays) Then
-						dNext = MakeNextTradeDate(dNext, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+					If dNext <> MakeTradeDate(dNext, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays) Then
+						dNext = MakeNextTradeDate(dNext, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					End If
 					
 					nCount = nCount - 1
 				Loop  While nCount > 0
 				dDaysLater = dNext
-			Case enuPeriodicity.QuarterBars
+			Case enuPeriodicity.enuPeriodQuarterly
 				Do
 					nMonth = Month(dNext)
 					nYear = Year(dNext)
@@ -720,19 +720,19 @@ Friend Class CTradePeriod
 					End If
 					
 					dNext = DateSerial(nYear, nMonth, 1)
-					If dNext <> MakeTradeDate(dNext, enuPeriodicity.DailyBars, 1, bIgnoreHolidays) Then
-						dNext = MakeNextTradeDate(dNext, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+					If dNext <> MakeTradeDate(dNext, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays) Then
+						dNext = MakeNextTradeDate(dNext, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 					End If
 					
 					nCount = nCount - 1
 				Loop  While nCount > 0
 				dDaysLater = dNext
-			Case enuPeriodicity.YearBars
+			Case enuPeriodicity.enuPeriodYearly
 				' Jan 1 of the year compression years after dDate's year, moved forward to a
 				' daily bar if it is not one.
 				dDaysLater = DateSerial(Year(dDate) + nCount, 1, 1)
-				If dDaysLater <> MakeTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays) Then
-					dDaysLater = MakeNextTradeDate(dDaysLater, enuPeriodicity.DailyBars, 1, bIgnoreHolidays)
+				If dDaysLater <> MakeTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays) Then
+					dDaysLater = MakeNextTradeDate(dDaysLater, enuPeriodicity.enuPeriodDaily, 1, bIgnoreHolidays)
 				End If
 			Case Else
 				Err.Raise(vbObjectError + 1000, "CTradePeriod.MakeNextTradeDate", "Invalid PC: " & nPeriodicity & "/" & nCompression)
@@ -763,13 +763,13 @@ Friend Class CTradePeriod
 		' Month, quarter and year counts are calendar boundaries crossed; compression,
 		' holidays and sessions are ignored. 31 Jan to 1 Feb gives 1. A later dDate1 gives a
 		' negative count.
-		If nPeriodicity = enuPeriodicity.MonthBars Then
+		If nPeriodicity = enuPeriodicity.enuPeriodMonthly Then
 			Return DateDiff(DateInterval.Month, dDate1, dDate2)
 		End If
-		If nPeriodicity = enuPeriodicity.QuarterBars Then
+		If nPeriodicity = enuPeriodicity.enuPeriodQuarterly Then
 			Return DateDiff(DateInterval.Quarter, dDate1, dDate2)
 		End If
-		If nPeriodicity = enuPeriodicity.YearBars Then
+		If nPeriodicity = enuPeriodicity.enuPeriodYearly Then
 			Return DateDiff(DateInterval.Year, dDate1, dDate2)
 		End If
 		
@@ -777,9 +777,9 @@ Friend Class CTradePeriod
 		dGround2 = GetDateZero(dDate2, oDateZero2)
 		dGround1 = dGround1.AddDays(7.0#)
 		
-		If nPeriodicity = enuPeriodicity.DailyBars Then
+		If nPeriodicity = enuPeriodicity.enuPeriodDaily Then
 			nBarsPerDay = mnNumSessions
-		ElseIf nPeriodicity = enuPeriodicity.WeeklyBars Then 
+		ElseIf nPeriodicity = enuPeriodicity.enuPeriodWeekly Then 
 			nBarsPerDay = 1
 		Else
 			
@@ -839,7 +839,7 @@ Friend Class CTradePeriod
 		Loop 
 		
 		NumTradeBarsBetween = nNumBarsBetween + nNumDaysBetween + nBarsPerDay * nWeekCount
-		If nPeriodicity = enuPeriodicity.DailyBars Then
+		If nPeriodicity = enuPeriodicity.enuPeriodDaily Then
 			NumTradeBarsBetween = NumTradeBarsBetween + 1
 		End If
 	End Function
@@ -877,7 +877,7 @@ Friend Class CTradePeriod
 		Dim Duration As Integer
 		
 		Select Case nPeriodicity
-			Case enuPeriodicity.IntradayBars
+			Case enuPeriodicity.enuPeriodMinutes
 				dSessionOpen = madSessionOpen(nSession)
 				dSessionClose = madSessionClose(nSession)
 				
@@ -903,7 +903,7 @@ Friend Class CTradePeriod
 		Dim Duration As Integer
 		
 		Select Case nPeriodicity
-			Case enuPeriodicity.IntradayBars
+			Case enuPeriodicity.enuPeriodMinutes
 				dTemp = madSessionOpen(nSession)
 				' Example: open 09:30, 5-minute bars, time 09:47. CInt(17 / 5) = 3, so the
 				' start is 09:40. The loop stops at 09:50, and since that is not the time

@@ -148,7 +148,7 @@ Partial Public Class CTradePeriodMgr
                 If VelnoMex.CPeriod.IsCalculated(nPeriodicity) Then
                     oPeriod = VelnoMex.CProfile.GetPeriod(nPeriodicity, nCompression)
                     If oPeriod Is Nothing Then
-                        DefaultTP = GetTradePeriodPC(msDefCountry, msDefExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityDaily, 1)
+                        DefaultTP = GetTradePeriodPC(msDefCountry, msDefExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodDaily, 1)
                     Else
                         DefaultTP = GetTradePeriodPC(msDefCountry, msDefExchange, nPeriodicity, nCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression)
                     End If
@@ -355,12 +355,12 @@ Partial Public Class CTradePeriodMgr
     ''' <summary>
     ''' The defaults are: no base periodicity, no offset, and holidays honoured.
     ''' </summary>
-    Public Function GetReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short, ByVal nTimeZone As ZenveLor.enuNSTimeZone, ByVal oNotify As VelnoMex.ITradePeriodNotify) As ZenveLor.INSTradePeriodPC Implements VelnoMex.ITradePeriodMgr.GetReference
+    Public Function GetReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short, Optional ByVal nTimeZone As ZenveLor.enuNSTimeZone = ZenveLor.enuNSTimeZone.enuTZSystem, Optional ByVal oNotify As VelnoMex.ITradePeriodNotify = Nothing) As ZenveLor.INSTradePeriodPC Implements VelnoMex.ITradePeriodMgr.GetReference
         Dim sNativeStack As String = String.Empty
         Try
             GetReference = GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, _
-                enuPeriodicity.pcPeriodicityNone, 0, nTimeZone, 0, _
-                enuPeriodicity.pcPeriodicityNone, False, oNotify)
+                enuPeriodicity.enuPeriodInvalid, 0, nTimeZone, 0, _
+                enuPeriodicity.enuPeriodInvalid, False, oNotify)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -492,7 +492,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 MakeTradeDate = Date.FromOADate(0)
             End If
@@ -507,7 +507,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 ConvertTBOToDate = Date.FromOADate(0)
             End If
@@ -522,7 +522,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 ConvertDateToTBO = -1
             End If
@@ -537,7 +537,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 DateBarsAfter = Date.FromOADate(0)
             End If
@@ -552,7 +552,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 NumTradeBarsBetween = -1
             End If
@@ -567,7 +567,7 @@ Partial Public Class CTradePeriodMgr
         Try
             Dim oTradePeriodPC As ZenveLor.INSTradePeriodPC
 
-            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.pcPeriodicityNone, 1)
+            oTradePeriodPC = GetTradePeriodPC(sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1)
             If oTradePeriodPC Is Nothing Then
                 IsValidDate = False
             End If
@@ -607,59 +607,59 @@ Partial Public Class CTradePeriodMgr
 
             Select Case nDiffGmt
                 Case -12
-                    eTZId = enuNSTimeZone.nsTimeZoneIDLinedateLine
+                    eTZId = enuNSTimeZone.enuTZDateline
                 Case -11
-                    eTZId = enuNSTimeZone.nsTimeZoneIDSamoa
+                    eTZId = enuNSTimeZone.enuTZSamoa
                 Case -10
-                    eTZId = enuNSTimeZone.nsTimeZoneIDHawaiian
+                    eTZId = enuNSTimeZone.enuTZHawaiian
                 Case -9
-                    eTZId = enuNSTimeZone.nsTimeZoneIDAlaskan
+                    eTZId = enuNSTimeZone.enuTZAlaskan
                 Case -8
-                    eTZId = enuNSTimeZone.nsTimeZoneIDPacific
+                    eTZId = enuNSTimeZone.enuTZPacific
                 Case -7
-                    eTZId = enuNSTimeZone.nsTimeZoneIDMountain
+                    eTZId = enuNSTimeZone.enuTZMountain
                 Case -6
-                    eTZId = enuNSTimeZone.nsTimeZoneIDCentral
+                    eTZId = enuNSTimeZone.enuTZCentral
                 Case -5
-                    eTZId = enuNSTimeZone.nsTimeZoneIDEastern
+                    eTZId = enuNSTimeZone.enuTZEastern
                 Case -4
-                    eTZId = enuNSTimeZone.nsTimeZoneIDAtlanticCanada
+                    eTZId = enuNSTimeZone.enuTZAtlantic
                 Case -3
-                    eTZId = enuNSTimeZone.nsTimeZoneIDSA
+                    eTZId = enuNSTimeZone.enuTZSAEastern
                 Case -2
-                    eTZId = enuNSTimeZone.nsTimeZoneIDMidAtlantic
+                    eTZId = enuNSTimeZone.enuTZMidAtlantic
                 Case -1
-                    eTZId = enuNSTimeZone.nsTimeZoneIDAzores
+                    eTZId = enuNSTimeZone.enuTZAzores
                 Case 0
-                    eTZId = enuNSTimeZone.nsTimeZoneIDMonrovia
+                    eTZId = enuNSTimeZone.enuTZGreenwich
                 Case 1
-                    eTZId = enuNSTimeZone.nsTimeZoneIDEurope
+                    eTZId = enuNSTimeZone.enuTZWEurope
                 Case 2
-                    eTZId = enuNSTimeZone.nsTimeZoneIDIsrael
+                    eTZId = enuNSTimeZone.enuTZIsrael
                 Case 3
-                    eTZId = enuNSTimeZone.nsTimeZoneIDRussian
+                    eTZId = enuNSTimeZone.enuTZRussian
                 Case 4
-                    eTZId = enuNSTimeZone.nsTimeZoneIDArabian
+                    eTZId = enuNSTimeZone.enuTZArabian
                 Case 5
-                    eTZId = enuNSTimeZone.nsTimeZoneIDIran
+                    eTZId = enuNSTimeZone.enuTZIran
                 Case 6
-                    eTZId = enuNSTimeZone.nsTimeZoneIDAstan
+                    eTZId = enuNSTimeZone.enuTZNCentralAsia
                 Case 7
-                    eTZId = enuNSTimeZone.nsTimeZoneIDIndia
+                    eTZId = enuNSTimeZone.enuTZIndia
                 Case 8
-                    eTZId = enuNSTimeZone.nsTimeZoneIDKatmandu
+                    eTZId = enuNSTimeZone.enuTZNepal
                 Case 9
-                    eTZId = enuNSTimeZone.nsTimeZoneIDCentralAsia
+                    eTZId = enuNSTimeZone.enuTZCentralAsia
                 Case 10
-                    eTZId = enuNSTimeZone.nsTimeZoneIDMyanmar
+                    eTZId = enuNSTimeZone.enuTZMyanmar
                 Case 11
-                    eTZId = enuNSTimeZone.nsTimeZoneIDSESA
+                    eTZId = enuNSTimeZone.enuTZSEAsia
                 Case 12
-                    eTZId = enuNSTimeZone.nsTimeZoneIDChina
+                    eTZId = enuNSTimeZone.enuTZChina
                 Case 13
-                    eTZId = enuNSTimeZone.nsTimeZoneIDAustralian
+                    eTZId = enuNSTimeZone.enuTZAUSEastern
                 Case Else
-                    eTZId = enuNSTimeZone.nsTimeZoneNotDefined
+                    eTZId = enuNSTimeZone.enuTZInvalid
             End Select
 
             DefaultTimeZoneId = eTZId
@@ -722,7 +722,7 @@ Partial Public Class CTradePeriodMgr
         Dim sKey As String, sKeyPC As String
 
         If VelnoMex.CPeriod.IsCalculated(nPeriodicity) Then
-            If Not (nBasePeriodicity <> enuPeriodicity.pcPeriodicityNone AndAlso Not VelnoMex.CPeriod.IsNonTimeBased(nBasePeriodicity)) Then
+            If Not (nBasePeriodicity <> enuPeriodicity.enuPeriodInvalid AndAlso Not VelnoMex.CPeriod.IsNonTimeBased(nBasePeriodicity)) Then
                 Throw New ApplicationException("Invalid base PC: " & nBasePeriodicity.ToString)
             Else
                 nPeriodicity = nBasePeriodicity
@@ -732,7 +732,7 @@ Partial Public Class CTradePeriodMgr
 
         'See if TradePeriodPC exists. If is does, return reference
         sKeyPC = KeyPC(Nothing, sCountry, sExchange, nPeriodicity, nCompression, nBasePeriodicity, nBaseCompression, _
-                       CType(0, enuNSTimeZone), 0, enuPeriodicity.pcPeriodicityNone, False)
+                       CType(0, enuNSTimeZone), 0, enuPeriodicity.enuPeriodInvalid, False)
         If mcolTradePeriodsPC.ContainsKey(sKeyPC) Then
             GetTradePeriodPC = mcolTradePeriodsPC.Item(sKeyPC)
         Else
@@ -886,8 +886,8 @@ Partial Public Class CTradePeriodMgr
 
         ' The NULL defaults are: time zone Eastern, weekend daily bars hidden, and 0 expected
         ' sessions.
-        nTimeZone = modDBUtils.Int16ScreenForNull(rs, nPosTimeZone, enuNSTimeZone.nsTimeZoneIDEastern)
-        nState = modDBUtils.Int16ScreenForNull(rs, nPosDailyBarsInWeekend, enuDailyBarsInWeekend.dbwHide)
+        nTimeZone = modDBUtils.Int16ScreenForNull(rs, nPosTimeZone, CShort(enuNSTimeZone.enuTZEastern))
+        nState = modDBUtils.Int16ScreenForNull(rs, nPosDailyBarsInWeekend, CShort(enuDailyBarsInWeekend.enuNoDailyBarsInWeekend))
         nNumSessions = modDBUtils.Int16ScreenForNull(rs, nPosNumberOfSessions, 0)
 
         oTP = New CTradePeriod
@@ -995,8 +995,8 @@ Partial Public Class CTradePeriodMgr
                     nPosPriceModifier = rs.GetOrdinal("PriceModifier")
                     fPriceModifier = modDBUtils.DoubleScreenForNull(rs, nPosPriceModifier, 1)
 
-                    nTimeZone = modDBUtils.Int16ScreenForNull(rs, nPosTimeZone, enuNSTimeZone.nsTimeZoneIDEastern)
-                    nState = modDBUtils.Int16ScreenForNull(rs, nPosDailyBarsInWeekend, enuDailyBarsInWeekend.dbwHide)
+                    nTimeZone = modDBUtils.Int16ScreenForNull(rs, nPosTimeZone, CShort(enuNSTimeZone.enuTZEastern))
+                    nState = modDBUtils.Int16ScreenForNull(rs, nPosDailyBarsInWeekend, CShort(enuDailyBarsInWeekend.enuNoDailyBarsInWeekend))
                     nNumSessions = modDBUtils.Int16ScreenForNull(rs, nPosNumberOfSessions, 0)
 
                     oTP = New CTradePeriod
@@ -1121,7 +1121,7 @@ Partial Public Class CTradePeriodMgr
                 Continue For
             End If
 
-            oTP.ProcessSessions(enuNSTimeZone.nsTimeZoneIDUTC)
+            oTP.ProcessSessions(enuNSTimeZone.enuTZGreenwich)
         Next
 
         rs.Close()
@@ -1197,9 +1197,9 @@ Partial Public Class CTradePeriodMgr
     Public Sub DoExchangeSettings(ByVal bEditSymbolsDBCountry As Boolean) Implements VelnoMex.ITradePeriodMgr.DoExchangeSettings
         Dim sNativeStack As String = String.Empty
         Try
-            Dim oForm As frmExchangeEdit
+            Dim oForm As frmEditExchange
             ' Modal dialog that receives this manager and is disposed once closed.
-            oForm = New frmExchangeEdit
+            oForm = New frmEditExchange
             oForm.Initialize(Me, bEditSymbolsDBCountry)
             oForm.ShowDialog()
             oForm.Dispose()
@@ -1273,7 +1273,7 @@ Partial Public Class CTradePeriodMgr
             FixErrors()
 
             nStep = 5
-            goSystemTimeZone = goTZManager.TimeZone(enuNSTimeZone.nsTimeZoneIDUTC)
+            goSystemTimeZone = goTZManager.TimeZone(enuNSTimeZone.enuTZGreenwich)
 
             nStep = 6
             ' Create a case-insensitive sorted list
@@ -1357,7 +1357,7 @@ Partial Public Class CTradePeriodMgr
         ' NULL offset read as -5. One UPDATE covers every row sharing that offset. An offset
         ' outside -12..13 maps to NotDefined, so such rows stay candidates on the next run.
         sSQL = "SELECT * FROM [ExchangeInfo] WHERE TimeZoneId IS NULL OR " & _
-               "[TimeZoneId]=" & enuNSTimeZone.nsTimeZoneNotDefined
+               "[TimeZoneId]=" & enuNSTimeZone.enuTZInvalid
         rs = gdbExchanges.GetDataReader(sSQL)
         Try
             nPosTimeZone = rs.GetOrdinal("Time Zone")
@@ -1665,7 +1665,7 @@ Partial Public Class CTradePeriodMgr
         End Try
     End Function
 
-    Public ReadOnly Property BASETBOOFFSET() As Integer
+    Public ReadOnly Property BASETBOOFFSET() As Integer Implements VelnoMex.ITradePeriodMgr.BASETBOOFFSET
         Get
             Dim sNativeStack As String = String.Empty
             Try

@@ -64,12 +64,12 @@ Friend Class CTradePeriodPC
         End Get
     End Property
 
-    Public ReadOnly Property BasePeriodicity() As ZenveLor.enuPeriodicity
+    Public ReadOnly Property BasePeriodicity() As ZenveLor.enuPeriodicity Implements INSTradePeriodPC.BasePeriodicity
         Get
             BasePeriodicity = mnBasePeriodicity
         End Get
     End Property
-    Public ReadOnly Property BaseCompression() As Short
+    Public ReadOnly Property BaseCompression() As Short Implements INSTradePeriodPC.BaseCompression
         Get
             BaseCompression = mnBaseCompression
         End Get
@@ -77,13 +77,13 @@ Friend Class CTradePeriodPC
 
     Friend Overrides ReadOnly Property Country() As String
         Get
-            Country = Country
+            Country = moTradePeriod.Country
         End Get
     End Property
 
     Friend Overrides ReadOnly Property Exchange() As String
         Get
-            Exchange = Exchange
+            Exchange = moTradePeriod.Exchange
         End Get
     End Property
 
@@ -92,7 +92,7 @@ Friend Class CTradePeriodPC
             CalculatedTimeZone = moTradePeriod.CalculatedTimeZone
         End Get
     End Property
-    Public ReadOnly Property HasOvernightSessions() As Boolean
+    Public ReadOnly Property HasOvernightSessions() As Boolean Implements INSTradePeriodPC.HasOvernightSessions
         Get
             HasOvernightSessions = moTradePeriod.HasOvernightSessions
         End Get
@@ -127,13 +127,13 @@ Friend Class CTradePeriodPC
         End Get
     End Property
 
-    Public ReadOnly Property TickSize() As Double
+    Public ReadOnly Property TickSize() As Double Implements INSTradePeriodPC.TickSize
         Get
             TickSize = moTradePeriod.TickSize
         End Get
     End Property
 
-    Public ReadOnly Property PriceModifier() As Double
+    Public ReadOnly Property PriceModifier() As Double Implements INSTradePeriodPC.PriceModifier
         Get
             PriceModifier = moTradePeriod.PriceModifier
         End Get
@@ -297,9 +297,9 @@ Friend Class CTradePeriodPC
         ' compression 2 gives 7000 / 7 / 2 + 50 = 550 elements.
         Select Case nPeriodicity 'periodicity
             'number of trading days will expand to accomodate incoming data.
-            Case enuPeriodicity.MINUTE_PERDAY
+            Case enuPeriodicity.enuPeriodMinutes
                 mlCount = 350
-            Case enuPeriodicity.DAILY
+            Case enuPeriodicity.enuPeriodDaily
                 If nCompression <> 1 Then
                     mlCount = CInt(MyNow().Subtract(New Date(1989, 10, 23)).TotalDays / 7 / Me.Compression) + 50
                 Else
@@ -307,25 +307,25 @@ Friend Class CTradePeriodPC
                     'of prices.  Calc TBO will grow to bigger later.
                     mlCount = 510
                 End If
-            Case enuPeriodicity.WEEKLY
+            Case enuPeriodicity.enuPeriodWeekly
                 If nCompression <> 1 Then
                     mlCount = CInt(MyNow().Subtract(New Date(1989, 10, 23)).TotalDays / 7 / Me.Compression) + 50
                 Else
                     mlCount = 110
                 End If
-            Case enuPeriodicity.MONTHLY
+            Case enuPeriodicity.enuPeriodMonthly
                 If nCompression <> 1 Then
                     mlCount = CInt(MyNow().Subtract(New Date(1989, 10, 23)).TotalDays / 31 / Me.Compression) + 25
                 Else
                     mlCount = 12 * 2 + 8
                 End If
-            Case enuPeriodicity.QUARTERLY
+            Case enuPeriodicity.enuPeriodQuarterly
                 If nCompression <> 1 Then
                     mlCount = CInt(MyNow().Subtract(New Date(1989, 10, 23)).TotalDays / 93 / Me.Compression) + 25
                 Else
                     mlCount = 4 * 2
                 End If
-            Case enuPeriodicity.YEARLY
+            Case enuPeriodicity.enuPeriodYearly
                 If nCompression <> 1 Then
                     mlCount = CInt(MyNow().Subtract(New Date(1989, 10, 23)).TotalDays / 360 / Me.Compression) + 10
                 Else
@@ -557,7 +557,7 @@ Friend Class CTradePeriodPC
 
         dValidDate = INSTradePeriodPC_ConvertTBOToDate(lTBO)
         'Close enough to the bar date, or no further check for this periodicity
-        If dDate.Ticks - dValidDate.Ticks < DATE_SECOND.Ticks Or (mnPeriodicity <> enuPeriodicity.MINUTE_PERDAY And mnPeriodicity <> enuPeriodicity.DAILY) Then
+        If dDate.Ticks - dValidDate.Ticks < DATE_SECOND.Ticks Or (mnPeriodicity <> enuPeriodicity.enuPeriodMinutes And mnPeriodicity <> enuPeriodicity.enuPeriodDaily) Then
             Return True
         End If
         'check if the trade period is defined as all sessions
@@ -571,7 +571,7 @@ Friend Class CTradePeriodPC
             dNewDate = dValidDate
         Else
             Select Case mnPeriodicity 'periodicity
-                Case enuPeriodicity.DAILY 'daily
+                Case enuPeriodicity.enuPeriodDaily 'daily
                     'also verify that day being asked for falls on a session
                     dDate = moTradePeriod.UnfixDateDST(dDate)
                     dDateZero = GetDateZero(dDate, dDateTime)
@@ -590,7 +590,7 @@ Friend Class CTradePeriodPC
                     ' The result is the calendar day of dDate at the bar's time of day.
                     dNewDate = dDate.Date.Add(dValidDate.TimeOfDay)
 
-                Case enuPeriodicity.MINUTE_PERDAY
+                Case enuPeriodicity.enuPeriodMinutes
                     If InSessionInternal(dDate) Then
                         Dim dDateVar As Date = dDate.Date
                         Dim dFirstSessionOpen As Date = dDateVar.Add(dValidDate.TimeOfDay)
@@ -621,7 +621,7 @@ Friend Class CTradePeriodPC
         Dim lSearchLimit As Integer
         ' Intraday and compression-1 dates must match a stored bar exactly. Compressed daily dates
         ' may fall back to the bar before.
-        If mnPeriodicity = enuPeriodicity.MINUTE_PERDAY OrElse mnCompression = 1 Then
+        If mnPeriodicity = enuPeriodicity.enuPeriodMinutes OrElse mnCompression = 1 Then
             lSearchLimit = BinarySearchDate(madDate, mlCount, dNewDate, True)
         Else
             lSearchLimit = BinarySearchDate(madDate, mlCount, dNewDate)
@@ -654,8 +654,8 @@ Friend Class CTradePeriodPC
         End If
         ' Only bDateValid is used. It decides between the bar containing dDate and the next bar.
         GetDateZero(dDate, dTime)
-        moTradePeriod.GetTradeSessionNumber(dTime, enuPeriodicity.DAILY, bDateValid)
-        If mnPeriodicity = enuPeriodicity.DAILY Then
+        moTradePeriod.GetTradeSessionNumber(dTime, enuPeriodicity.enuPeriodDaily, bDateValid)
+        If mnPeriodicity = enuPeriodicity.enuPeriodDaily Then
             If bDateValid Then
                 dAdjustDate = INSTradePeriodPC_MakeTradeDate(dDate)
             Else
@@ -665,13 +665,13 @@ Friend Class CTradePeriodPC
             ' Other periodicities snap to the daily calendar of the trade period, then skip
             ' holidays.
             If bDateValid Then
-                dAdjustDate = moTradePeriod.MakeTradeDate(dDate, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                dAdjustDate = moTradePeriod.MakeTradeDate(dDate, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
             Else
-                dAdjustDate = moTradePeriod.MakeNextTradeDate(dDate, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                dAdjustDate = moTradePeriod.MakeNextTradeDate(dDate, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
             End If
             If Not mbIgnoreHolidays Then
                 Do While moTradePeriod.IsHoliday(dAdjustDate)
-                    dAdjustDate = moTradePeriod.MakeNextTradeDate(dAdjustDate, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                    dAdjustDate = moTradePeriod.MakeNextTradeDate(dAdjustDate, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
                 Loop
             End If
         End If
@@ -818,15 +818,15 @@ Friend Class CTradePeriodPC
         Return True
     End Function
 
-    Public Function IsHoliday(ByVal dDate As Date) As Boolean
+    Public Function IsHoliday(ByVal dDate As Date) As Boolean Implements INSTradePeriodPC.IsHoliday
         Return moTradePeriod.IsHoliday(dDate)
     End Function
 
-    Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer
+    Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer Implements INSTradePeriodPC.GetHolidays
         Return moTradePeriod.GetHolidays(adHolidayStart, adHolidayEnd)
     End Function
 
-    Public Function AdjustDateDST(ByVal dDate As Date, ByVal bReverse As Boolean) As Date
+    Public Function AdjustDateDST(ByVal dDate As Date, ByVal bReverse As Boolean) As Date Implements INSTradePeriodPC.AdjustDateDST
         If bReverse Then
             AdjustDateDST = moTradePeriod.UnfixDateDST(dDate)
         Else
@@ -987,13 +987,13 @@ Friend Class CTradePeriodPC
                 ' For weekly and longer periodicities, and for compressed daily, a holiday bar is
                 ' kept but its date is moved to the next trading day. For daily compression 1 and
                 ' intraday, holiday bars are dropped entirely (see the Else branch).
-                If ((mnPeriodicity <> enuPeriodicity.DAILY) Or ((mnPeriodicity = enuPeriodicity.DAILY) And mnCompression > 1)) _
-                        And (mnPeriodicity <> enuPeriodicity.MINUTE_PERDAY) Then
+                If ((mnPeriodicity <> enuPeriodicity.enuPeriodDaily) Or ((mnPeriodicity = enuPeriodicity.enuPeriodDaily) And mnCompression > 1)) _
+                        And (mnPeriodicity <> enuPeriodicity.enuPeriodMinutes) Then
                     dToday = dDate
                     AddDateOffset(dToday)
                     If Not mbIgnoreHolidays Then
                         Do While moTradePeriod.IsHoliday(dToday)
-                            dToday = moTradePeriod.MakeNextTradeDate(dToday, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                            dToday = moTradePeriod.MakeNextTradeDate(dToday, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
                         Loop
                     End If
 
@@ -1056,13 +1056,13 @@ Friend Class CTradePeriodPC
                     mdStartDate = dDate
                 End If
 
-                If ((mnPeriodicity <> enuPeriodicity.DAILY) Or ((mnPeriodicity = enuPeriodicity.DAILY) And mnCompression > 1)) _
-                        And (mnPeriodicity <> enuPeriodicity.MINUTE_PERDAY) Then
+                If ((mnPeriodicity <> enuPeriodicity.enuPeriodDaily) Or ((mnPeriodicity = enuPeriodicity.enuPeriodDaily) And mnCompression > 1)) _
+                        And (mnPeriodicity <> enuPeriodicity.enuPeriodMinutes) Then
                     dToday = dDate
                     AddDateOffset(dToday)
                     If Not mbIgnoreHolidays Then
                         Do While moTradePeriod.IsHoliday(dToday)
-                            dToday = moTradePeriod.MakeNextTradeDate(dToday, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                            dToday = moTradePeriod.MakeNextTradeDate(dToday, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
                         Loop
                     End If
 
@@ -1101,7 +1101,7 @@ Friend Class CTradePeriodPC
                 End If
 
                 '           Adding bars after the latest bar
-                If (mnPeriodicity <= enuPeriodicity.DAILY) And (dToday > mdMaxDate) Then    ' No more are needed/can be calculated
+                If (mnPeriodicity <= enuPeriodicity.enuPeriodDaily) And (dToday > mdMaxDate) Then    ' No more are needed/can be calculated
                     Exit Do
                 End If
 
@@ -1187,7 +1187,7 @@ Friend Class CTradePeriodPC
             ' Compressed daily-and-longer series are built forward from the fixed start date, so
             ' compressed bars line up with that date whatever the current date is. Compression 1
             ' and intraday series are built backward from the end date.
-            If mnPeriodicity >= enuPeriodicity.DAILY And mnCompression <> 1 Then
+            If mnPeriodicity >= enuPeriodicity.enuPeriodDaily And mnCompression <> 1 Then
                 If CalculateTBO(New Date(1989, 10, 23), 0, mlCount - 1, False) < 0 Then
                     Return False
                 End If
@@ -1285,17 +1285,17 @@ Friend Class CTradePeriodPC
     ''' </summary>
     Private Function GetGrowSize(ByVal bForward As Boolean) As Integer
         Select Case mnPeriodicity  'periodicity
-            Case enuPeriodicity.MINUTE_PERDAY
+            Case enuPeriodicity.enuPeriodMinutes
                 Return 500
-            Case enuPeriodicity.DAILY
+            Case enuPeriodicity.enuPeriodDaily
                 Return CInt(IIf(bForward, 100, 500))
-            Case enuPeriodicity.WEEKLY
+            Case enuPeriodicity.enuPeriodWeekly
                 Return CInt(IIf(bForward, 50, 200))
-            Case enuPeriodicity.MONTHLY
+            Case enuPeriodicity.enuPeriodMonthly
                 Return CInt(IIf(bForward, 30, 100))
-            Case enuPeriodicity.QUARTERLY
+            Case enuPeriodicity.enuPeriodQuarterly
                 Return CInt(IIf(bForward, 10, 50))
-            Case enuPeriodicity.YEARLY
+            Case enuPeriodicity.enuPeriodYearly
                 Return CInt(IIf(bForward, 10, 30))
             Case Else
                 Return 500
@@ -1310,17 +1310,17 @@ Friend Class CTradePeriodPC
     Private Sub UpdateDateBounds()
         'set up the maximum date
         Select Case CInt(mnPeriodicity) 'periodicity
-            Case enuPeriodicity.MINUTE_PERDAY
+            Case enuPeriodicity.enuPeriodMinutes
                 mdMaxDate = DateAdd(DateInterval.Day, 3650, MyNow())
-            Case enuPeriodicity.DAILY 'daily
+            Case enuPeriodicity.enuPeriodDaily 'daily
                 mdMaxDate = DateAdd(DateInterval.Day, 10000, MyNow())
-            Case enuPeriodicity.WEEKLY 'weekly
+            Case enuPeriodicity.enuPeriodWeekly 'weekly
                 mdMaxDate = DateAdd(DateInterval.WeekOfYear, 1000, MyNow())
-            Case enuPeriodicity.MONTHLY
+            Case enuPeriodicity.enuPeriodMonthly
                 mdMaxDate = DateAdd(DateInterval.Month, 1000, MyNow())
-            Case enuPeriodicity.QUARTERLY
+            Case enuPeriodicity.enuPeriodQuarterly
                 mdMaxDate = DateAdd(DateInterval.Quarter, 500, MyNow())
-            Case enuPeriodicity.YEARLY
+            Case enuPeriodicity.enuPeriodYearly
                 mdMaxDate = DateAdd(DateInterval.Year, 100, MyNow())
             Case Else
                 mdMaxDate = DateAdd(DateInterval.Day, 100, MyNow())
@@ -1334,7 +1334,7 @@ Friend Class CTradePeriodPC
         mdMaxDate = moTradePeriod.MakeNextTradeDate(mdMaxDate, mnPeriodicity, mnCompression, mbIgnoreHolidays)
         If Not mbIgnoreHolidays Then
             Do While moTradePeriod.IsHoliday(mdMaxDate)
-                mdMaxDate = moTradePeriod.MakeNextTradeDate(mdMaxDate, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                mdMaxDate = moTradePeriod.MakeNextTradeDate(mdMaxDate, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
             Loop
         End If
 
@@ -1348,7 +1348,7 @@ Friend Class CTradePeriodPC
         ' back one per lNumBars TBOs until fewer than two days' worth remain below mlFirstTBO.
         ' Example: 1950 weekly minutes at compression 5 gives 390 bars and lNumBars 57. From
         ' 500000 that is about 8770 days back, unless the 1970 floor is reached first.
-        If (mnPeriodicity = enuPeriodicity.MINUTE_PERDAY) Then 'for intraday--calculate on a session basis
+        If (mnPeriodicity = enuPeriodicity.enuPeriodMinutes) Then 'for intraday--calculate on a session basis
             Dim dDateZero As Date
             Dim dTime As Date
             Dim lMinutes As Integer
@@ -1398,7 +1398,7 @@ Friend Class CTradePeriodPC
         ' must not fall on a holiday.
         Do Until mdMinDate > #1/1/1970# AndAlso (mbIgnoreHolidays OrElse Not moTradePeriod.IsHoliday(mdMinDate))
             If IsIntradayPeriodicity(mnPeriodicity) Then
-                mdMinDate = moTradePeriod.MakeNextTradeDate(mdMinDate, enuPeriodicity.DAILY, 1, mbIgnoreHolidays)
+                mdMinDate = moTradePeriod.MakeNextTradeDate(mdMinDate, enuPeriodicity.enuPeriodDaily, 1, mbIgnoreHolidays)
             Else
                 mdMinDate = moTradePeriod.MakeNextTradeDate(mdMinDate, mnPeriodicity, 1, mbIgnoreHolidays)
             End If
@@ -1410,11 +1410,11 @@ Friend Class CTradePeriodPC
 
     Private Sub CalcNumBarsPerYear()
         Select Case CInt(mnPeriodicity)
-            Case enuPeriodicity.DAILY
+            Case enuPeriodicity.enuPeriodDaily
                 mlNumBarsPerYear = 52 * 5
-            Case enuPeriodicity.WEEKLY
+            Case enuPeriodicity.enuPeriodWeekly
                 mlNumBarsPerYear = 52
-            Case enuPeriodicity.MINUTE_PERDAY
+            Case enuPeriodicity.enuPeriodMinutes
                 Dim dTimeNow As Date = MyNow()
                 Dim dStartTime As Date = INSTradePeriodPC_SessionOpen(dTimeNow, 0)
                 Dim dEndTime As Date = INSTradePeriodPC_SessionClose(dTimeNow, 0)
@@ -1453,15 +1453,15 @@ Friend Class CTradePeriodPC
         ' compression 1, so the end falls on a boundary of the longer period.
         If Not IsIntradayPeriodicity(mnPeriodicity) AndAlso mnCompression > 1 Then
             Select Case mnPeriodicity
-                Case enuPeriodicity.DAILY 'daily
-                    nPeriodicity = enuPeriodicity.WEEKLY
-                Case enuPeriodicity.WEEKLY 'weekly
-                    nPeriodicity = enuPeriodicity.MONTHLY
-                Case enuPeriodicity.MONTHLY
-                    nPeriodicity = enuPeriodicity.QUARTERLY
-                Case enuPeriodicity.QUARTERLY
-                    nPeriodicity = enuPeriodicity.YEARLY
-                Case enuPeriodicity.YEARLY
+                Case enuPeriodicity.enuPeriodDaily 'daily
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
+                Case enuPeriodicity.enuPeriodWeekly 'weekly
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
+                Case enuPeriodicity.enuPeriodMonthly
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
+                Case enuPeriodicity.enuPeriodQuarterly
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
+                Case enuPeriodicity.enuPeriodYearly
                     'Do nothing
                 Case Else
                     Throw New ApplicationException("Invalid periodicity: " & mnPeriodicity.ToString)
@@ -1486,19 +1486,19 @@ Friend Class CTradePeriodPC
     Private Sub AddDateOffset(ByRef dDate As Date)
         If mnOffset = 0 Then Exit Sub
         Select Case mnOffsetPeriodicity 'periodicity
-            Case enuPeriodicity.MINUTE_PERDAY 'echo 1 Minute
+            Case enuPeriodicity.enuPeriodMinutes 'echo 1 Minute
                 dDate = dDate.AddMinutes(mnOffset)
-            Case enuPeriodicity.DAILY 'echo 1 Day
+            Case enuPeriodicity.enuPeriodDaily 'echo 1 Day
                 dDate = dDate.AddDays(mnOffset)
-            Case enuPeriodicity.WEEKLY 'Echo 1 week
+            Case enuPeriodicity.enuPeriodWeekly 'Echo 1 week
                 ' A weekly offset is counted as five days per unit.
                 dDate = dDate.AddDays(mnOffset * 5)
-            Case enuPeriodicity.MONTHLY 'echo 1 Month
+            Case enuPeriodicity.enuPeriodMonthly 'echo 1 Month
                 ' AddMonths clamps the day to the end of a shorter month.
                 dDate = dDate.AddMonths(mnOffset)
-            Case enuPeriodicity.QUARTERLY 'echo 1 Quarter
+            Case enuPeriodicity.enuPeriodQuarterly 'echo 1 Quarter
                 dDate = dDate.AddMonths(mnOffset * 3)
-            Case enuPeriodicity.YEARLY
+            Case enuPeriodicity.enuPeriodYearly
                 dDate = dDate.AddYears(mnOffset)
             Case Else
                 Throw New NotSupportedException(String.Format("{0} not suported as trade period offset", mnOffsetPeriodicity))

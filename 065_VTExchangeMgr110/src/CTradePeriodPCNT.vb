@@ -168,7 +168,7 @@ Public Class CTradePeriodPCNT
     End Get
   End Property
 
-  Public ReadOnly Property TickSize As Double
+  Public ReadOnly Property TickSize As Double Implements INSTradePeriodPC.TickSize
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -182,7 +182,7 @@ Public Class CTradePeriodPCNT
     End Get
   End Property
 
-  Public ReadOnly Property PriceModifier As Double
+  Public ReadOnly Property PriceModifier As Double Implements INSTradePeriodPC.PriceModifier
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -228,7 +228,7 @@ Public Class CTradePeriodPCNT
     Return moBasePC.DateTZLocalToExchange(dDate, bUseDST)
   End Function
 
-  Public ReadOnly Property HasOvernightSessions As Boolean
+  Public ReadOnly Property HasOvernightSessions As Boolean Implements INSTradePeriodPC.HasOvernightSessions
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -253,7 +253,7 @@ Public Class CTradePeriodPCNT
     Return moBasePC.IsDuringDST(dDate)
   End Function
 
-  Public Function IsHoliday(dDate As Date) As Boolean
+  Public Function IsHoliday(dDate As Date) As Boolean Implements INSTradePeriodPC.IsHoliday
     'Return TRUE if the specified date falls on a holiday, FALSE otherwise
     Dim sNativeInfo As String = String.Empty
     Try
@@ -266,7 +266,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function InSession(dDate As Date) As Boolean
+  Public Function InSession(dDate As Date) As Boolean Implements INSTradePeriodPC.InSession
     'Return TRUE if the specified date/time falls within a valid session for the given weekday
     Dim sNativeInfo As String = String.Empty
     Try
@@ -279,7 +279,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function AdjustDailyDate(dDate As Date, bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean
+  Public Function AdjustDailyDate(dDate As Date, bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean Implements INSTradePeriodPC.AdjustDailyDate
     'dAdjustDate = the date and time to adjust
     'bLocalTime = True to adjust in local time, False for exchange time
     'Returns TRUE if DST is in effect and the time was adjusted
@@ -295,7 +295,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function AdjustDateDST(dDate As Date, bReverse As Boolean) As Date
+  Public Function AdjustDateDST(dDate As Date, bReverse As Boolean) As Date Implements INSTradePeriodPC.AdjustDateDST
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.AdjustDateDST"
@@ -349,7 +349,7 @@ Public Class CTradePeriodPCNT
     End Get
   End Property
 
-  Public ReadOnly Property NumBarsPerYear As Integer
+  Public ReadOnly Property NumBarsPerYear As Integer Implements INSTradePeriodPC.NumBarsPerYear
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -364,7 +364,7 @@ Public Class CTradePeriodPCNT
   End Property
 
 
-  Public Function ConvertDateToTBO(dDate As Date) As Integer
+  Public Function ConvertDateToTBO(dDate As Date) As Integer Implements INSTradePeriodPC.ConvertDateToTBO
     'Given the date, return the TBO
     'If there are any missing trade dates, increment the TBO, e.g. [2] MLK day, [4] Presidents day
     'Given trade date, return a trade bar offset (TBO)
@@ -424,7 +424,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function ConvertTBOToDate(lTBO As Integer) As Date
+  Public Function ConvertTBOToDate(lTBO As Integer) As Date Implements INSTradePeriodPC.ConvertTBOToDate
     'Given a TBO (Trade Bar Offset), determine the date
     'e.g lTBO = 0: return the first date in the DP dataset
     '    lTBO = 1: return the 2nd date in the DP dataset
@@ -470,7 +470,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function MakeTradeDate(dDate As Date) As Date
+  Public Function MakeTradeDate(dDate As Date) As Date Implements INSTradePeriodPC.MakeTradeDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.MakeTradeDate"
@@ -489,7 +489,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function DateBarsAfter(dDate As Date, lNumBars As Integer) As Date
+  Public Function DateBarsAfter(dDate As Date, lNumBars As Integer) As Date Implements INSTradePeriodPC.DateBarsAfter
     Dim sNativeInfo As String = String.Empty
     Try
       If moDP Is Nothing Then
@@ -505,7 +505,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function NextTradeDate(dDate As Date) As Date
+  Public Function NextTradeDate(dDate As Date) As Date Implements INSTradePeriodPC.NextTradeDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.NextTradeDate"
@@ -518,7 +518,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function PrevTradeDate(dDate As Date) As Date
+  Public Function PrevTradeDate(dDate As Date) As Date Implements INSTradePeriodPC.PrevTradeDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.PrevTradeDate"
@@ -531,7 +531,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function NumTradeBarsBetween(dDate1 As Date, dDate2 As Date) As Integer
+  Public Function NumTradeBarsBetween(dDate1 As Date, dDate2 As Date) As Integer Implements INSTradePeriodPC.NumTradeBarsBetween
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.NumTradeBarsBetween"
@@ -546,7 +546,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function MakeOpenDate(dDate As Date) As Date
+  Public Function MakeOpenDate(dDate As Date) As Date Implements INSTradePeriodPC.MakeOpenDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.MakeOpenDate"
@@ -558,7 +558,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function MakeCloseDate(dDate As Date) As Date
+  Public Function MakeCloseDate(dDate As Date) As Date Implements INSTradePeriodPC.MakeCloseDate
     'Given a Date, return the Close date
     'Close date is entered as the Start date but the time it will close
     '7/12/2008 -- ensure date does not go past the session close
@@ -583,7 +583,7 @@ Public Class CTradePeriodPCNT
     Return moBasePC.MakeBarCloseDate(dDate)
   End Function
 
-  Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date)
+  Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date) Implements INSTradePeriodPC.GetDateBounds
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.GetDateBounds"
@@ -594,7 +594,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Sub
 
-  Public Function IsValidDate(dDate As Date) As Boolean
+  Public Function IsValidDate(dDate As Date) As Boolean Implements INSTradePeriodPC.IsValidDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.IsValidDate"
@@ -612,7 +612,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Overloads Function ValidateDate(dDate As Date, nRec As Integer, ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean
+  Public Overloads Function ValidateDate(dDate As Date, nRec As Integer, ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean Implements INSTradePeriodPC.ValidateDate
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.ValidateDate"
@@ -627,7 +627,7 @@ Public Class CTradePeriodPCNT
     End Try
   End Function
 
-  Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer
+  Public Function GetHolidays(ByRef adHolidayStart() As Date, ByRef adHolidayEnd() As Date) As Integer Implements INSTradePeriodPC.GetHolidays
     Dim sNativeInfo As String = String.Empty
     Try
       Const sPROC As String = "CTradePeriodPCNT.GetHolidays"

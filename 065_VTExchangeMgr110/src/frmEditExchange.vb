@@ -19,6 +19,7 @@ Friend Class frmEditExchange
 	''' False while controls are being filled, so the change handlers skip writing to moExchange.
 	''' </summary>
 	Private mbInitialized As Boolean
+	Private moTPMgr As CTradePeriodMgr
 
 	Private WithEvents moGridSessions As VelnoMex.CGrid
 	''' <summary>
@@ -190,6 +191,22 @@ Friend Class frmEditExchange
 		PopulateData()
 		
 		mbInitialized = True
+	End Sub
+	
+	''' <summary>
+	''' Exchange Information (CTradePeriodMgr.DoExchangeSettings): with bEditSymbolsDBCountry the
+	''' country of the symbols database is chosen first. Opens the exchange picked in
+	''' frmExchangeSelect, or a new exchange when none is picked.
+	''' </summary>
+	Public Sub Initialize(ByVal oTPMgr As CTradePeriodMgr, ByVal bEditSymbolsDBCountry As Boolean)
+		Dim sCountry As String = String.Empty, sExchange As String = String.Empty
+		If bEditSymbolsDBCountry Then
+			Using oForm As New frmSelectCountryDB
+				oForm.SelectCountry(oTPMgr.SymbolsDBCountry)
+			End Using
+		End If
+		oTPMgr.DoExchangeSelect(sCountry, sExchange)
+		Initialize(oTPMgr, sCountry, sExchange)
 	End Sub
 	
 	Private Sub txtDescription_TextChanged(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles txtDescription.TextChanged
@@ -452,7 +469,7 @@ Friend Class frmEditExchange
 		aColWidthDef(4) = 55
 		aColWidth = aColWidthDef
 		VelnoMex.CGrid.InitGrid(tdbSessions)
-		moGridSessions = New VelnoMex.CGrid(tdbSessions, VelnoMex.CGrid.enuMultiSelect.[Simple], True)
+		moGridSessions = New VelnoMex.CGrid(tdbSessions, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 		moGridSessions.PageOneRow = True
 		tdbSessions.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
 		tdbSessions.AllowColSelect = False 

@@ -21,6 +21,7 @@ Friend Class frmExchangeHolidayEdit
 	Private msCountry As String
 	Private msExchange As String
 	Private mbChanges As Boolean
+	Private moTPMgr As CTradePeriodMgr
 
     Public Sub Initialize(ByVal oTPMgr As CTradePeriodMgr)
         moTPMgr = oTPMgr
@@ -203,7 +204,7 @@ Friend Class frmExchangeHolidayEdit
     End Sub
 
     Private Sub LoadList(ByVal oList As System.Windows.Forms.ListBox, ByVal sQuery As String, ByVal sField As String)
-        Dim oRST As System.Data.OleDb.OleDbDataReader
+        Dim oRST As OleDb.OleDbDataReader
         Dim lFldIdx As Integer 'index pointing to element value
 
         oRST = gdbExchanges.GetDataReaderEx(sQuery)
@@ -234,7 +235,7 @@ Friend Class frmExchangeHolidayEdit
     End Sub
 
     Private Sub DisplayHolidays(ByVal sCountry As String, ByVal sExchange As String)
-        Dim oRST As System.Data.OleDb.OleDbDataReader
+        Dim oRST As OleDb.OleDbDataReader
         Dim dTempStartDate As DateTime
         Dim dTempEndDate As DateTime
         Dim sDate As String
@@ -257,9 +258,9 @@ Friend Class frmExchangeHolidayEdit
             ' A null start or end date becomes 1/1/2970.
             dTempStartDate = modDBUtils.DateScreenForNull(oRST, "Start Time", #1/1/2970#)
             ' Stored dates are UTC and are converted to the exchange's zone for display.
-            dTempStartDate = goTZManager.ConvertDate(dTempStartDate, enuNSTimeZone.nsUTC, eTimeZone, False)
+            dTempStartDate = goTZManager.ConvertDate(dTempStartDate, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
             dTempEndDate = modDBUtils.DateScreenForNull(oRST, "End Time", #1/1/2970#)
-            dTempEndDate = goTZManager.ConvertDate(dTempEndDate, enuNSTimeZone.nsUTC, eTimeZone, False)
+            dTempEndDate = goTZManager.ConvertDate(dTempEndDate, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
 
             'determine if the entry covers a whole day ...
             If DateDiff(DateInterval.Minute, dTempStartDate, dTempEndDate) = TRADE_DAY_MINUTES Then
@@ -325,8 +326,8 @@ Friend Class frmExchangeHolidayEdit
             'we only want the start day up to the start time
             dStartDate = System.DateTime.FromOADate(dStartDate.ToOADate - 0.0006944444444444445#)
 
-            dTempStartDate = goTZManager.ConvertDate(dTempStartDate, eTimeZone, enuNSTimeZone.nsUTC, False)
-            dStartDate = goTZManager.ConvertDate(dStartDate, eTimeZone, enuNSTimeZone.nsUTC, False)
+            dTempStartDate = goTZManager.ConvertDate(dTempStartDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
+            dStartDate = goTZManager.ConvertDate(dStartDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
             'first save start ... to start time of that day, if start time is not at
             'the beginning of the day, e.g. 8:00 AM.
             If dStartDate > dTempStartDate Then
@@ -340,8 +341,8 @@ Friend Class frmExchangeHolidayEdit
             End If
 
             'now save end ... from end time to end of the day
-            dTempEndDate = goTZManager.ConvertDate(dTempEndDate, eTimeZone, enuNSTimeZone.nsUTC, False)
-            dEndDate = goTZManager.ConvertDate(dEndDate, eTimeZone, enuNSTimeZone.nsUTC, False)
+            dTempEndDate = goTZManager.ConvertDate(dTempEndDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
+            dEndDate = goTZManager.ConvertDate(dEndDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
             ' Likewise, no evening block is written when the session ends at 23:59.
             If dTempEndDate > dEndDate Then
                 bRetVal = NewHoliday(sCountry, sExchange, dEndDate, dTempEndDate)
@@ -362,8 +363,8 @@ Friend Class frmExchangeHolidayEdit
             If bNewHols Then DisplayHolidays(sCountry, sExchange)
         Else
             ' For a whole-day holiday, both ends are converted to UTC exactly as given.
-            dStartDate = goTZManager.ConvertDate(dStartDate, eTimeZone, enuNSTimeZone.nsUTC, False)
-            dEndDate = goTZManager.ConvertDate(dEndDate, eTimeZone, enuNSTimeZone.nsUTC, False)
+            dStartDate = goTZManager.ConvertDate(dStartDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
+            dEndDate = goTZManager.ConvertDate(dEndDate, eTimeZone, enuNSTimeZone.enuTZGreenwich, False)
             bRetVal = NewHoliday(sCountry, sExchange, dStartDate, dEndDate)
             If bRetVal = True Then
                 SaveHolidayToDB(sCountry, sExchange, dStartDate, dEndDate)
@@ -381,7 +382,7 @@ Friend Class frmExchangeHolidayEdit
     Public Function RemoveHoliday() As Boolean
         Dim dTempEndDate As DateTime
         Dim dTempStartDate As DateTime
-        Dim oRST As System.Data.OleDb.OleDbDataReader
+        Dim oRST As OleDb.OleDbDataReader
         Dim dEndDate As DateTime
         Dim dStartDate As DateTime
         Dim lRecs As Integer
@@ -408,9 +409,9 @@ Friend Class frmExchangeHolidayEdit
         Try
             Do While oRST.Read
                 dTempStartDate = modDBUtils.DateScreenForNull(oRST, "Start Time", #1/1/2970#)
-                dStartDate = goTZManager.ConvertDate(dTempStartDate, enuNSTimeZone.nsUTC, eTimeZone, False)
+                dStartDate = goTZManager.ConvertDate(dTempStartDate, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
                 dTempEndDate = modDBUtils.DateScreenForNull(oRST, "End Time", #1/1/2970#)
-                dEndDate = goTZManager.ConvertDate(dTempEndDate, enuNSTimeZone.nsUTC, eTimeZone, False)
+                dEndDate = goTZManager.ConvertDate(dTempEndDate, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
 
                 ' This must build the same text as DisplayHolidays does. The selected list entry
                 ' is found only by matching this string, so if the two formats differ, nothing is
@@ -472,7 +473,7 @@ Friend Class frmExchangeHolidayEdit
 
         Try   ' ErrorHandler: 
 
-            Dim oRST As System.Data.OleDb.OleDbDataReader
+            Dim oRST As OleDb.OleDbDataReader
             Dim sSql As String
 
             If sExchange = ALL_EXCHANGES Then
@@ -485,11 +486,11 @@ Friend Class frmExchangeHolidayEdit
             Try
 
                 If oRST.Read Then
-                    Return CType(modDBUtils.Int16ScreenForNull(oRST, "TimeZoneID", CShort(enuNSTimeZone.nsEST)), enuNSTimeZone)
+                    Return CType(modDBUtils.Int16ScreenForNull(oRST, "TimeZoneID", CShort(enuNSTimeZone.enuTZEastern)), enuNSTimeZone)
                 End If
 
                 ' With no matching row, or a null TimeZoneID, the time zone falls back to nsEST.
-                Return enuNSTimeZone.nsEST
+                Return enuNSTimeZone.enuTZEastern
 
             Finally
                 oRST.Close()
@@ -512,7 +513,7 @@ Friend Class frmExchangeHolidayEdit
         Try   ' ErrorHandler: 
 
             Dim eTimeZone As enuNSTimeZone
-            Dim oRST As System.Data.OleDb.OleDbDataReader
+            Dim oRST As OleDb.OleDbDataReader
             Dim sSQL As String
 
             ' "(All Exchanges)" has no session times of its own, so the trade period manager's
@@ -535,8 +536,8 @@ Friend Class frmExchangeHolidayEdit
 
                 'move the times from data timezone (usually UTC) to exchange time
                 eTimeZone = GetExchangeTimeZone(sCountry, sExchange)
-                dStartTime = goTZManager.ConvertDate(dStartTime, enuNSTimeZone.nsUTC, eTimeZone, False)
-                dEndTime = goTZManager.ConvertDate(dEndTime, enuNSTimeZone.nsUTC, eTimeZone, False)
+                dStartTime = goTZManager.ConvertDate(dStartTime, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
+                dEndTime = goTZManager.ConvertDate(dEndTime, enuNSTimeZone.enuTZGreenwich, eTimeZone, False)
 
                 'just want the time, not the date part
                 dStartTime = FormatDateTime(dStartTime, DateFormat.ShortTime)

@@ -26,10 +26,10 @@ Friend Module modTradePeriodUtils
       enuDailyBarsBothSundaySaturday = 3
    End Enum
 
-   Public DATE_SECOND As TimeSpan
-   Public DATE_MINUTE As TimeSpan
-   Public DATE_HOUR As TimeSpan
-   Public DATE_EPSILON As TimeSpan
+   Public DATE_SECOND As TimeSpan = TimeSpan.FromSeconds(1)
+   Public DATE_MINUTE As TimeSpan = TimeSpan.FromMinutes(1)
+   Public DATE_HOUR As TimeSpan = TimeSpan.FromHours(1)
+   Public DATE_EPSILON As TimeSpan = TimeSpan.FromMilliseconds(500)
 
    ''' <summary>
    ''' A time-only literal, so this is midnight of 1/1/0001, the same value as Date.MinValue.
@@ -72,55 +72,6 @@ Friend Module modTradePeriodUtils
    Public Declare Function FileTimeToSystemTime Lib "kernel32" _
       (ByRef lpFileTime As FILETIME, _
       ByRef lpSystemTime As SYSTEMTIME) As Integer
-
-   Public Structure SYSTEMTIME
-      Dim wYear As Short
-      Dim wMonth As Short
-      Dim wDayOfWeek As Short
-      Dim wDay As Short
-      Dim wHour As Short
-      Dim wMinute As Short
-      Dim wSecond As Short
-      Dim wMilliseconds As Short
-      ''' <summary>
-      ''' Eight Short fields at two bytes each give 16; keep this equal to the bytes FromBinary
-      ''' reads.
-      ''' </summary>
-      Public Shared ReadOnly Property Size() As Integer
-         Get
-            Dim nSize As Integer
-            Dim sNativeCallStack As String = String.Empty
-            Try
-               Dim dummy As Short
-               nSize = 8 * Len(dummy)
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
-               modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
-                                  "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeCallStack, False)
-            End Try
-            Return nSize
-         End Get
-      End Property
-      ''' <summary>
-      ''' Reads in declaration order, which is the Win32 SYSTEMTIME layout; fields read before a
-      ''' failed read keep their new values.
-      ''' </summary>
-      Public Sub FromBinary(ByVal oReader As BinaryReader)
-         Dim sNativeCallStack As String = String.Empty
-         Try
-            wYear = oReader.ReadInt16
-            wMonth = oReader.ReadInt16
-            wDayOfWeek = oReader.ReadInt16
-            wDay = oReader.ReadInt16
-            wHour = oReader.ReadInt16
-            wMinute = oReader.ReadInt16
-            wSecond = oReader.ReadInt16
-            wMilliseconds = oReader.ReadInt16
-         Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
-            modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
-                               "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeCallStack, False)
-         End Try
-      End Sub
-   End Structure
 
    Public Structure TIME_ZONE_INFORMATION
       Dim Bias As Integer
@@ -330,7 +281,7 @@ Friend Module modTradePeriodUtils
    Public Function CalcDateDiffPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dDate1 As Date, ByVal dDate2 As Date) As Integer
       'NEW: supports daily, weekly & montly
       Select Case nPeriodicity
-         Case enuPeriodicity.ptIntraday
+         Case enuPeriodicity.enuPeriodMinutes
             If (nCompression > 0) Then
                ' Minutes over compression, rounded by CInt to even: 90 minutes at compression 60
                ' gives 2, and 150 gives 2 as well.
@@ -339,19 +290,19 @@ Friend Module modTradePeriodUtils
                ' Zero or negative compression counts no bars instead of dividing by zero.
                Return 0
             End If
-         Case enuPeriodicity.ptDaily
+         Case enuPeriodicity.enuPeriodDaily
             ' DateDiff counts boundaries crossed, not whole periods: 23:59 to 00:01 the next day
             ' is 1 day, and a later dDate1 gives a negative count.
             CalcDateDiffPC = DateDiff(DateInterval.Day, dDate1, dDate2)
-         Case enuPeriodicity.ptWeekly
+         Case enuPeriodicity.enuPeriodWeekly
             ' Counts Sunday week starts crossed, since DateDiff's default first day of week is
             ' Sunday.
             CalcDateDiffPC = DateDiff(DateInterval.WeekOfYear, dDate1, dDate2)
-         Case enuPeriodicity.ptMonthly
+         Case enuPeriodicity.enuPeriodMonthly
             CalcDateDiffPC = DateDiff(DateInterval.Month, dDate1, dDate2)
-         Case enuPeriodicity.ptQuarterly
+         Case enuPeriodicity.enuPeriodQuarterly
             CalcDateDiffPC = DateDiff(DateInterval.Quarter, dDate1, dDate2)
-         Case enuPeriodicity.ptYearly
+         Case enuPeriodicity.enuPeriodYearly
             CalcDateDiffPC = DateDiff(DateInterval.Year, dDate1, dDate2)
          Case Else
             ' Unknown periodicities return -1, the same value a one-bar backward span gives.
@@ -370,17 +321,17 @@ Friend Module modTradePeriodUtils
          MaxTBOSize = BASE_TBO_OFFSET
       Else
          Select Case nPeriodicity
-            Case enuPeriodicity.ptIntraday
+            Case enuPeriodicity.enuPeriodMinutes
                MaxTBOSize = BASE_TBO_OFFSET
-            Case enuPeriodicity.ptDaily
+            Case enuPeriodicity.enuPeriodDaily
                MaxTBOSize = 14000
-            Case enuPeriodicity.ptWeekly
+            Case enuPeriodicity.enuPeriodWeekly
                MaxTBOSize = 2250
-            Case enuPeriodicity.ptMonthly
+            Case enuPeriodicity.enuPeriodMonthly
                MaxTBOSize = 480
-            Case enuPeriodicity.ptQuarterly
+            Case enuPeriodicity.enuPeriodQuarterly
                MaxTBOSize = 160
-            Case enuPeriodicity.ptYearly
+            Case enuPeriodicity.enuPeriodYearly
                MaxTBOSize = 40
             Case Else
                MaxTBOSize = 10000

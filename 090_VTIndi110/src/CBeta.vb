@@ -140,7 +140,7 @@ Public NotInheritable Class CBeta
 
       Dim sSymbol As String = ParameterValueString(mnPARAM_SYMBOL)
       ' The reference series is requested at this chart's periodicity and compression.
-      Dim oSymbolDP As ZenveLor.CNSDPBase = oDP.GetDPEx(sSymbol, "US", "", ZenveLor.enuSymbolType.Unknown, oDP.Periodicity, oDP.Compression)
+      Dim oSymbolDP As ZenveLor.CNSDPBase = oDP.GetDPEx(sSymbol, "US", "", ZenveLor.enuSymbolType.enuSymbolTypeInvalid, oDP.Periodicity, oDP.Compression)
       If IsNothing(oSymbolDP) Then Exit Function
       If oSymbolDP.NumRec <= 0 Then Exit Function
 

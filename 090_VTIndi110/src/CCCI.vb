@@ -41,7 +41,7 @@ Public NotInheritable Class CCCI
                     ' upper bound 2, which gives three entries.
                     Dim iNumPlotGuides As Integer = 3
                     'Do not use Lowest or Highest values in the indicator Array data
-                    oPlot.PlotFullScaleCustom(iNumPlotGuides, afPlotGuides, asPlotGuides, afIndicatorArray, afIndicatorArray, False, oPlot.Palette(enuPCDPalette.enuHistoricalPCDGreen))
+                    oPlot.PlotFullScaleCustom(iNumPlotGuides, afPlotGuides, asPlotGuides, afIndicatorArray, afIndicatorArray, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 End If
             End With

@@ -135,7 +135,7 @@ Public NotInheritable Class CCOTNetLongs
             afParams = New Single() {0}
 
             'Get COT net Longs
-            oCalcs = oDP.GetDPCalculation(enuDPCalculationType.edpcalcCOTNetLongs, enuTerm.eCOTTermLong, afParams)
+            oCalcs = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeCOTNetLongData, enuTerm.enuTermLong, afParams)
 
             ' No calculation is available for this data set, so failure is reported before any
             ' output argument is assigned.

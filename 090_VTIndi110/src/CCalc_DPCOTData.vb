@@ -75,7 +75,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case 5
                     ArrayIntegerData = CopyArray(manWeekDPRecs)
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
                     ArrayIntegerData = Nothing
             End Select
 
@@ -112,7 +112,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     Case 5
                         ArrayName = "Week DP Records"
                     Case Else
-                        Err.Raise(COMError_Not_Implemented)
+                        Err.Raise(E_NOTIMPL)
                         ArrayName = Nothing
                 End Select
 
@@ -136,17 +136,17 @@ Public NotInheritable Class CCalc_DPCOTData
 
             Select Case nArrayIndex
                 Case 0
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 1
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 2
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 3
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 4
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 5
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.IntegerArray
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuInteger
                 Case Else
                     Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
             End Select
@@ -172,7 +172,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 ElseIf nArrayIndex < 6 Then
                     ArrayNumRec = mnWeekRecs
                 Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
                 End If
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -203,7 +203,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case 4
                     ArraySingleData = CopyArray(mafMax)
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
                     ArraySingleData = Nothing
             End Select
 
@@ -407,7 +407,7 @@ Public NotInheritable Class CCalc_DPCOTData
             DateData = Nothing
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -417,7 +417,7 @@ Public NotInheritable Class CCalc_DPCOTData
             '------------------------------------------------------------------
             ' Sets the specified data
             '------------------------------------------------------------------
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
 
@@ -436,7 +436,7 @@ Public NotInheritable Class CCalc_DPCOTData
                         ' lRec must be below mnWeekRecs.
                         IntegerData = manWeekDPRecs(lRec)
                     Case Else
-                        Err.Raise(COMError_Not_Implemented)
+                        Err.Raise(E_NOTIMPL)
                 End Select
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -454,7 +454,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case 5
                     manWeekDPRecs(lRec) = Value
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Set
@@ -514,7 +514,7 @@ Public NotInheritable Class CCalc_DPCOTData
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             '------------------------------------------------------------------
             ' Returns the specified paramenter name
@@ -524,7 +524,7 @@ Public NotInheritable Class CCalc_DPCOTData
             ParameterName = Nothing
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
                 ParameterName = vbNullString
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -543,7 +543,7 @@ Public NotInheritable Class CCalc_DPCOTData
             ParameterValue = 0
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -560,7 +560,7 @@ Public NotInheritable Class CCalc_DPCOTData
             If Not nIndex = 0 Then
                 ' Index 0 is accepted and ignored even though NumParameters is 0. Any other index
                 ' raises, with no Try, straight to the caller.
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
             End If
         End Set
     End Property
@@ -575,7 +575,7 @@ Public NotInheritable Class CCalc_DPCOTData
             ParameterValueDefault = 0
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -598,7 +598,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     ' ArrayNumRec(5) keeps the count from the last Calculate.
                     manWeekDPRecs = CopyArray(anData)
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -629,7 +629,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case 4
                     mafMax = CopyArray(afData)
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -645,7 +645,7 @@ Public NotInheritable Class CCalc_DPCOTData
 
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -677,7 +677,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     Case 4
                         SingleData = mafMax(lRec)
                     Case Else
-                        Err.Raise(COMError_Not_Implemented)
+                        Err.Raise(E_NOTIMPL)
                 End Select
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -704,7 +704,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case 4
                     mafMax(lRec) = Value
                 Case Else
-                    Err.Raise(COMError_Not_Implemented)
+                    Err.Raise(E_NOTIMPL)
             End Select
 
         End Set
@@ -742,7 +742,7 @@ Public NotInheritable Class CCalc_DPCOTData
         TrendLineData = Nothing
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -762,7 +762,7 @@ Public NotInheritable Class CCalc_DPCOTData
             TrendLineDataByRecord = Nothing
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -800,7 +800,7 @@ Public NotInheritable Class CCalc_DPCOTData
 
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -814,7 +814,7 @@ Public NotInheritable Class CCalc_DPCOTData
         WildersPivotData = False
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -845,7 +845,7 @@ Public NotInheritable Class CCalc_DPCOTData
 
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
@@ -862,7 +862,7 @@ Public NotInheritable Class CCalc_DPCOTData
         ArrayDateData = Nothing
         Try
 
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
             ArrayDateData = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -880,7 +880,7 @@ Public NotInheritable Class CCalc_DPCOTData
             StringValue = Nothing
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
                 StringValue = Nothing
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
@@ -888,7 +888,7 @@ Public NotInheritable Class CCalc_DPCOTData
             End Try
         End Get
         Set(ByVal Value As String)
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Property BooleanValue(ByVal nParam As Integer) As Boolean
@@ -901,14 +901,14 @@ Public NotInheritable Class CCalc_DPCOTData
             BooleanValue = Nothing
             Try
 
-                Err.Raise(COMError_Not_Implemented)
+                Err.Raise(E_NOTIMPL)
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCaller)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaller, False)
             End Try
         End Get
         Set(ByVal Value As Boolean)
-            Err.Raise(COMError_Not_Implemented)
+            Err.Raise(E_NOTIMPL)
         End Set
     End Property
     Public Overrides Property DateValue(ByVal nParam As Integer) As Date

@@ -110,7 +110,7 @@ Public NotInheritable Class CCalc_DPMedian
     End Property
 
     ' Name of parameter at position nIndex
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -250,7 +250,7 @@ Public NotInheritable Class CCalc_DPMedian
         Try
             Select Case nArrayIndex
                 Case 0
-                    ArrayType = enumCalculationArrayType.arrSingle
+                    ArrayType = enumCalculationArrayType.enuSingle
                 Case Else
                     ' This member throws an ArgumentOutOfRangeException instead of raising
                     ' E_NOTIMPL like the other index checks.

@@ -11,13 +11,10 @@ Imports ZenveLor
 
 
 ''' <summary>
-''' The Guid value and the ComClass class ID are the same and must stay that way. COM clients
-''' locate this class and its interface by these IDs, so changing either one breaks existing
-''' registrations.
+''' COM clients locate this class and its interface by the ComClass IDs, so changing either one
+''' breaks existing registrations.
 ''' </summary>
-<Guid("69AC9E81-EE24-48DE-8C4E-56D39576EE3B"), _
-    ClassInterface(ClassInterfaceType.None), _
-    ComClass("69AC9E81-EE24-48DE-8C4E-56D39576EE3B", "48AA9897-12F8-4E60-B638-5E5B396C5BDC")> _
+<ComClass("69AC9E81-EE24-48DE-8C4E-56D39576EE3B", "48AA9897-12F8-4E60-B638-5E5B396C5BDC")> _
 Public NotInheritable Class CCalc_DPSWLevels
     Inherits ZenveLor.CCalculationsBase
     Implements IDisposable
@@ -101,13 +98,13 @@ Public NotInheritable Class CCalc_DPSWLevels
         Try
             Select Case nArrayIndex
                 Case 0
-                    Return enumCalculationArrayType.enumInteger
+                    Return enumCalculationArrayType.enuInteger
                 Case 1
-                    Return enumCalculationArrayType.enumSingle
+                    Return enumCalculationArrayType.enuSingle
                 Case 2
-                    Return enumCalculationArrayType.enumInteger
+                    Return enumCalculationArrayType.enuInteger
                 Case 3
-                    Return enumCalculationArrayType.enumSingle
+                    Return enumCalculationArrayType.enuSingle
                 Case Else
                     ' This member throws ArgumentOutOfRangeException instead of raising the
                     ' numbered error used elsewhere. Callers therefore see a different error
@@ -279,7 +276,7 @@ Public NotInheritable Class CCalc_DPSWLevels
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Dim sNativeMessage As String = System.String.Empty
             Try

@@ -62,11 +62,11 @@ Public NotInheritable Class CCalc_DPTrendLines
                 ' Term is appended so the same calculation at different terms gets distinct IDs.
                 ' TERM_DAILY and unlisted terms return the bare name.
                 Select Case mnTerm
-                    Case enuTerm.TERM_SHORT
+                    Case enuTerm.enuTermShort
                         Return Name & " Short Term"
-                    Case enuTerm.TERM_MEDIUM
+                    Case enuTerm.enuTermMedium
                         Return Name & " Medium Term"
-                    Case enuTerm.TERM_LONG
+                    Case enuTerm.enuTermLong
                         Return Name & " Long Term"
                     Case Else
                         Return Name
@@ -124,7 +124,7 @@ Public NotInheritable Class CCalc_DPTrendLines
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ParameterName(nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(nIndex As Integer) As String
         Get
             Dim sMsg As String = String.Empty
 
@@ -252,13 +252,13 @@ Public NotInheritable Class CCalc_DPTrendLines
 
             Select Case nArrayIndex
                 Case 0
-                    Return enumCalculationArrayType.TYPE_INTEGER
+                    Return enumCalculationArrayType.enuInteger
                 Case 1
-                    Return enumCalculationArrayType.TYPE_INTEGER
+                    Return enumCalculationArrayType.enuInteger
                 Case 2
-                    Return enumCalculationArrayType.TYPE_SINGLE
+                    Return enumCalculationArrayType.enuSingle
                 Case 3
-                    Return enumCalculationArrayType.TYPE_SINGLE
+                    Return enumCalculationArrayType.enuSingle
                 Case Else
                     Throw New ArgumentOutOfRangeException(paramName:="nArrayIndex", actualValue:=nArrayIndex, message:="Invalid argument value to ArrayType()")
             End Select
@@ -504,17 +504,17 @@ Public NotInheritable Class CCalc_DPTrendLines
             ' Zig-zag option chosen per term. TERM_DAILY and any unlisted term both pass 0.
             Dim afDPCalculationOptParams() As Single = {0.0}
             Select Case mnTerm
-                Case enuTerm.TERM_LONG
+                Case enuTerm.enuTermLong
                     afDPCalculationOptParams(0) = 16
-                Case enuTerm.TERM_MEDIUM
+                Case enuTerm.enuTermMedium
                     afDPCalculationOptParams(0) = 7
-                Case enuTerm.TERM_SHORT
+                Case enuTerm.enuTermShort
                     afDPCalculationOptParams(0) = 3
-                Case enuTerm.TERM_DAILY
+                Case enuTerm.enuTermNone
                     afDPCalculationOptParams(0) = 0
 
             End Select
-            Dim oCalcPeakTroughs As CCalculationsBase = oDP.GetDPCalculation(enuDPCalculationType.DPCALC_ZIGZAG, mnTerm, afDPCalculationOptParams)
+            Dim oCalcPeakTroughs As CCalculationsBase = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mnTerm, afDPCalculationOptParams)
             ' Recomputes the zig-zag from record 0 if it covers fewer records than the data
             ' source.
             If oCalcPeakTroughs.ArrayNumRec(0) < oDP.NumRec Then
@@ -566,9 +566,9 @@ Public NotInheritable Class CCalc_DPTrendLines
         Dim afHigh() As Single
         Dim afLow() As Single
         Dim alTBO() As Long
-        tTLA = New tTEMPLINEARRAY(TLACHUNKSIZE)
+        tTLA = New tTEMPLINEARRAY With {.nMax = TLACHUNKSIZE, .atStack = New tTrendLine(TLACHUNKSIZE - 1) {}}
 
-        tCurHull = New tHULL(20)
+        tCurHull = New tHULL With {.nSize = 20, .anStack = New Integer(19) {}}
         nTLCreated = 0
         nLastPeak = 0
         nP = -1

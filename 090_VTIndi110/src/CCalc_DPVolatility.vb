@@ -156,7 +156,7 @@ STANDARD_CATCH_EXIT:
     '
     ' ParameterName
     '
-    Public Overloads Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public Overloads ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Const sPROCEDURE As String = "ParameterName"
 
@@ -385,7 +385,7 @@ STANDARD_CATCH_EXIT:
             Case 0
                 ' Index 0 is reported as a data array, the type served by ArraySingleData and
                 ' SingleData.
-                ArrayType = enumCalculationArrayType.ARRAY_TYPE_DATA
+                ArrayType = enumCalculationArrayType.enuSingle
             Case Else
                 ' Unlike the other members, a bad index here throws ArgumentOutOfRangeException
                 ' instead of raising the not-implemented error. Callers that check the error code
@@ -662,7 +662,7 @@ STANDARD_CATCH_EXIT:
     '
     ' TrendLineDataByRecord property
     '
-    Public Overloads Overrides Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As ZenveLor.tTrendLine
+    Public Overloads Overrides ReadOnly Property TrendLineDataByRecord(ByVal bUpper As Boolean, ByVal lRec As Integer) As ZenveLor.tTrendLine
         Get
             Const sPROCEDURE As String = "TrendLineDataByRecord"
 
@@ -685,12 +685,6 @@ STANDARD_CATCH_EXIT:
 
 STANDARD_CATCH_EXIT:
         End Get
-        Set(ByVal Value As ZenveLor.tTrendLine)
-            Const sPROCEDURE As String = "TrendLineDataByRecord"
-
-            Err.Raise(-2147467263)
-
-        End Set
     End Property
 
     '

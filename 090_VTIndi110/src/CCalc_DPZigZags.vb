@@ -97,7 +97,7 @@ Public NotInheritable Class CCalc_DPZigZags
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Const csFUNCTION As String = "ParameterName"
             Dim sNativeInfo As String = String.Empty
@@ -149,7 +149,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     Case 0
                         ' The default always reports the medium-term count of 7, whatever the
                         ' current Term is.
-                        ParameterValueDefault = GetTermDefaultPeriods(enuTerm.ecMedium)
+                        ParameterValueDefault = GetTermDefaultPeriods(enuTerm.enuTermMedium)
                     Case Else
                         ' &H80004001 is E_NOTIMPL; it is used here for any index other than 0.
                         Err.Raise(&H80004001)
@@ -203,9 +203,9 @@ Public NotInheritable Class CCalc_DPZigZags
         Try
             Select Case nArrayIndex
                 Case 0
-                    ArrayType = enumCalculationArrayType.ecINTEGER
+                    ArrayType = enumCalculationArrayType.enuInteger
                 Case 1
-                    ArrayType = enumCalculationArrayType.ecINTEGER
+                    ArrayType = enumCalculationArrayType.enuInteger
                 Case Else
                     ' Unlike the other members, an out-of-range index throws
                     ' ArgumentOutOfRangeException here, so the host sees a different error for
@@ -424,15 +424,15 @@ Public NotInheritable Class CCalc_DPZigZags
 
             ' High, low and record count are all read from the same source, so the arrays and
             ' mnNumRec describe one bar series.
-            afHigh = CNSDPBase(oDP).ArrHigh()
-            afLow = CNSDPBase(oDP).ArrLow()
-            mnNumRec = CNSDPBase(oDP).NumRec
+            afHigh = CType(oDP, CNSDPBase).ArrHigh()
+            afLow = CType(oDP, CNSDPBase).ArrLow()
+            mnNumRec = CType(oDP, CNSDPBase).NumRec
 
             If mbTempZigZags Then
                 ReDim afClose(mnNumRec - 1)
 
                 For lRec = 0 To mnNumRec - 1
-                    afClose(lRec) = CNSDPBase(oDP).ATREx(lRec, 14)
+                    afClose(lRec) = CType(oDP, CNSDPBase).ATREx(lRec, 14)
                 Next
             End If
 
@@ -489,11 +489,11 @@ Public NotInheritable Class CCalc_DPZigZags
         ' E_NOTIMPL with this method as source. There is no handler here, so the Term setter
         ' passes the error to its caller while Calculate logs it.
         Select Case nTerm
-            Case enuTerm.ecSmall
+            Case enuTerm.enuTermShort
                 GetTermDefaultPeriods = 3
-            Case enuTerm.ecMedium
+            Case enuTerm.enuTermMedium
                 GetTermDefaultPeriods = 7
-            Case enuTerm.ecLarge
+            Case enuTerm.enuTermLong
                 GetTermDefaultPeriods = 16
             Case Else
                 Err.Raise(&H80004001, "CCalc_DPZigZags.GetTermDefaultPeriods", "Invalid Term: " & nTerm)

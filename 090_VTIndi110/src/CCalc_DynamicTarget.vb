@@ -16,6 +16,15 @@ Public NotInheritable Class CCalc_DynamicTarget
 
 #Region "Storage & Variable Declarations"
 
+    ''' <summary>
+    ''' The swing direction that WildersPivotData reports for a bar: up after a low pivot, down
+    ''' after a high pivot.
+    ''' </summary>
+    Private Enum enuPivotType
+        PIVOT_TYPE_DOWN = -1
+        PIVOT_TYPE_UP = 1
+    End Enum
+
     Private mnTerm As enuTerm                           ' Required member variable for calculations
     Private mnATRPeriods As Integer                     ' ATR Periods
     Private mnPivotCount As Integer                     ' Pivot Count
@@ -134,7 +143,7 @@ Public NotInheritable Class CCalc_DynamicTarget
         End Get
     End Property
 
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -296,9 +305,9 @@ Public NotInheritable Class CCalc_DynamicTarget
         Try
             Select Case nArrayIndex
                 Case 0
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.ARRAY_TYPE_SINGLE
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case 1
-                    ArrayType = CCalculationsBase.enumCalculationArrayType.ARRAY_TYPE_SINGLE
+                    ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
                 Case Else
                     Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
             End Select
@@ -574,7 +583,7 @@ Public NotInheritable Class CCalc_DynamicTarget
 
             ' Request the calculation object that supplies the pivots
             Dim nCalcBase As CCalculationsBase = oDP.GetDPCalculation( _
-                    enuDPCalculationType.CALCULATION_ATR_TRAILING_STOP_SAR, _
+                    enuDPCalculationType.enuDPCalculationWildersPivots, _
                     -1, _
                     New Single() {mnATRPeriods, nMinPivotCount, mfPivotSense})
 

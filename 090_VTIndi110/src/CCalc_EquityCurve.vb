@@ -146,7 +146,7 @@ Public NotInheritable Class CCalc_EquityCurve : Inherits CCalculationsBase : _
     ''' <summary>
     ''' As the default property, obj(0) on an instance returns the parameter name.
     ''' </summary>
-    Default Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Default Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Dim sNativeStack As String = String.Empty
 
@@ -559,11 +559,11 @@ Public NotInheritable Class CCalc_EquityCurve : Inherits CCalculationsBase : _
 
             Select Case nArrayIndex
             Case 0
-                ArrayType = enumCalculationArrayType.calcarray_date
+                ArrayType = enumCalculationArrayType.enuDate
             Case 1
-                ArrayType = enumCalculationArrayType.calcarray_single
+                ArrayType = enumCalculationArrayType.enuSingle
             Case 2
-                ArrayType = enumCalculationArrayType.calcarray_single
+                ArrayType = enumCalculationArrayType.enuSingle
             Case Else
                 ' Unlike the other accessors, an unknown index here raises
                 ' ArgumentOutOfRangeException rather than the not-implemented error.

@@ -174,7 +174,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 			End Try
 		End Get
 	End Property
-	Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+	Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
 		Get
 			Dim sNativeStack As String = String.Empty
 			Try
@@ -267,7 +267,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 	Public Overrides Function ArrayType(ByVal nArrayIndex As Integer) As enumCalculationArrayType
 		Dim sNativeStack As String = String.Empty
 		Try
-			ArrayType = enumCalculationArrayType.SINGLE_DATA
+			ArrayType = enumCalculationArrayType.enuSingle
 		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
@@ -542,8 +542,8 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 			Dim oDailyDP As COTDPBase
 			' All curve math runs on one-day bars; other periodicities or compressions fetch a
 			' daily series.
-			If oDP.Periodicity <> enuPeriodicity.DAILY OrElse oDP.Compression <> 1 Then
-				oDailyDP = oDP.GetDP(enuDPConfirmation.NC, enuPeriodicity.DAILY, 1)
+			If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily OrElse oDP.Compression <> 1 Then
+				oDailyDP = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			Else
 				oDailyDP = oDP
 			End If
@@ -563,7 +563,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 			' Finds the earliest expiration among option legs; only option legs are expected to
 			' carry a Contract.
 			For i As Integer = 0 To .colPositions.Count - 1
-				If .colPositions(i).SymbolType = enuSymbolType.OPTION Then
+				If .colPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					If dMinExpDate <> New Date(1970, 1, 1) AndAlso _
 					  .colPositions(i).Contract.ExpirationDate >= dMinExpDate Then
 					Else
@@ -605,7 +605,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		Const k_fRANGE_ADJUST_PERCENT_RECTANGLE As Single = 5
 		Const k_fERROR_PERC_SPACING_RECTANGLE As Single = 0.1
 
-		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.BACKTEST)
+		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.SIMULATION_MODE)
 		' Inclusive day count: start 1 Jan and end 10 Jan give 10.
 		Dim nNumDays As Integer = (mtSettings.dEndDate - mtSettings.dStartDate).Days + 1
 
@@ -682,7 +682,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		Dim fRangeSpacingPercent As Single
 		Dim fDollarAmount As Single
 		Dim fTotalPositionValueAtEntry As Single
-		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.BACKTEST)
+		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.SIMULATION_MODE)
 		' Find Max Loss and Max Gain
 		fPositionValueAtMinExp = CTradeStats.PositionValueWithIV(colPositions, nDailyDPRec, fIVMultiplier, mtSettings.dStartDate, mtSettings.dStartDate, mtSettings.dMultiplierDate, _
 																 oDailyDP.Close(nDailyDPRec), oDailyDP.Close(nDailyDPRec) + (fATR * ATRRange), mtSettings.fCommissionPerContract)
@@ -896,7 +896,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 					If fMinForSubsequents < 0.01 Then fMinForSubsequents = 0.01
 				End If
 
-				bTradable = CTradeStats.PositionValueToPriceBinSearch(mtSettings.colPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fError, fBidAskSpread, nDPRec, dTickSize, dtExpiration, fMinForSubsequents, fMaxForSubsequents, Not (modUtilityMain.goGlobals.Mode = enuMode.BACKTEST), oDP.Date(nDPRec), mtSettings.dMultiplierDate, oDP.Close(nDPRec), fTempPrice)
+				bTradable = CTradeStats.PositionValueToPriceBinSearch(mtSettings.colPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fError, fBidAskSpread, nDPRec, dTickSize, dtExpiration, fMinForSubsequents, fMaxForSubsequents, Not (modUtilityMain.goGlobals.Mode = enuMode.SIMULATION_MODE), oDP.Date(nDPRec), mtSettings.dMultiplierDate, oDP.Close(nDPRec), fTempPrice)
 
 				nLoops += 1
 			Loop While (Not bTradable AndAlso TIIf(bForward, (nDaysBeforeExpiration <= nNumDays - 1), nDaysBeforeExpiration >= 1) AndAlso nLoops <= 10)
@@ -904,10 +904,10 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 			If bTradable Then
 				' The TBO of 23:59 on that date. It is one higher for intraday data or outside
 				' backtest mode.
-				afTBOs(nDaysBeforeExpiration) = oDP.TradePeriodPC.ConvertDateToTBO(oDP.TradePeriod(enuPeriodicity.DAILY, 1).MakeTradeDate(dtExpiration.AddHours(23).AddMinutes(59)))
+				afTBOs(nDaysBeforeExpiration) = oDP.TradePeriodPC.ConvertDateToTBO(oDP.TradePeriod(enuPeriodicity.enuPeriodDaily, 1).MakeTradeDate(dtExpiration.AddHours(23).AddMinutes(59)))
 
-				If oDP.Periodicity = enuPeriodicity.INTRADAY OrElse _
-				  (modUtilityMain.goGlobals.Mode <> enuMode.BACKTEST) Then
+				If oDP.Periodicity = enuPeriodicity.enuPeriodMinutes OrElse _
+				  (modUtilityMain.goGlobals.Mode <> enuMode.SIMULATION_MODE) Then
 					afTBOs(nDaysBeforeExpiration) += 1
 				End If
 
@@ -930,7 +930,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		Dim fPriceChangePerCalculation As Single
 		Dim dtExpiration As Date
 		Dim nIndex As Integer
-		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.BACKTEST)
+		Dim bRealTime As Boolean = (modUtilityMain.goGlobals.Mode <> enuMode.SIMULATION_MODE)
 		' For the current bar, the day offset moves the record to nCurrentRec; otherwise the
 		' record is moved nNumDays ahead and capped at the current bar.
 		Dim nDaysBeforeExpiration As Integer = TIIf(bCurrentBar, nNumDays - (nCurrentRec - nDPRec), 0)
@@ -943,7 +943,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		dMinExpDate = New Date(1970, 1, 1)
 
 		For i As Integer = 0 To colPositions.Count - 1
-			If colPositions(i).SymbolType = enuSymbolType.OPTION Then
+			If colPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 				' Strikes beyond the default range extend it by 1% of the underlying price past
 				' the strike.
 				If colPositions(i).Contract.StrikePrice > fHighest Then fHighest = colPositions(i).Contract.StrikePrice + fPriceUnderlier * 0.01F
@@ -1061,7 +1061,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		Dim nWidenBy As Single
 
 		Dim nIndex As Integer = -1
-		If oDP.Periodicity <> enuPeriodicity.DAILY OrElse oDP.Periodicity <> enuPeriodicity.INTRADAY Then
+		If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily OrElse oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
 			Exit Sub
 		End If
 		' Only pairs of curves are handled.

@@ -104,7 +104,7 @@ Public NotInheritable Class CCalc_PointAndFigure
       End Get
    End Property
 
-   Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+   Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
       Get
          Dim sETXT As String = String.Empty
          Try
@@ -215,7 +215,7 @@ Public NotInheritable Class CCalc_PointAndFigure
       Try
          Select Case nArrayIndex
             Case 0
-               Return enumCalculationArrayType.enumCAT_RECORD_BASED
+               Return enumCalculationArrayType.enuPointAndFigure
             Case Else
                Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
          End Select
@@ -650,7 +650,7 @@ Public NotInheritable Class CCalc_PointAndFigure
          'Start at the beginning of our data
          fBoxPrice = GetBoxByPrice(fBoxMultiplier, mafData(mnHIGH)(nStartRec), nBoxPrice)
          'Try this: one line for enum choice rather than a huge If-Then for the direction.
-         enuColDirection = DirectCast(IIf(oDP.Close(nStartRec) < oDP.Close(nStartRec + 1), enuDirection.enuUp, enuDirection.enuDown), enuDirection)
+         enuColDirection = DirectCast(IIf(oDP.Close(nStartRec) < oDP.Close(nStartRec + 1), enuDirection.enuDirectionUp, enuDirection.enuDirectionDown), enuDirection)
          ' Starting from scratch, the column direction comes from the first two closes, and equal
          ' closes start a down column.
          AllocColumns(1)
@@ -678,7 +678,7 @@ Public NotInheritable Class CCalc_PointAndFigure
       For nPriceIndex = nStartRec + 1 To nNumRec - 1
          enuColDirection = matColumns(nCurColumn).nDirection
          enuReverseDirection = ReverseDirection(enuColDirection)
-         fSign = DirectCast(IIf(enuColDirection = enuDirection.enuUp, 1.0F, -1.0F), Single)
+         fSign = DirectCast(IIf(enuColDirection = enuDirection.enuDirectionUp, 1.0F, -1.0F), Single)
 
          'If we have a huge number of boxes allocated, then something ugly has happened with our data...
          If System.Math.Abs(nBoxIndex) > MAX_BOXES Then
@@ -746,7 +746,7 @@ Public NotInheritable Class CCalc_PointAndFigure
                AllocColumns(nCurColumn + 1)
                enuColDirection = enuReverseDirection
                enuReverseDirection = ReverseDirection(enuColDirection)
-               fSign = DirectCast(IIf(enuColDirection = enuDirection.enuUp, 1.0F, -1.0F), Single)
+               fSign = DirectCast(IIf(enuColDirection = enuDirection.enuDirectionUp, 1.0F, -1.0F), Single)
                matColumns(nCurColumn).nFirstBoxIndex = nBoxIndex
                ' The old column's size is closed out here because the loop never returns to it. A
                ' low box of 98 and a high box of 103 give 6 boxes.
@@ -815,7 +815,7 @@ Public NotInheritable Class CCalc_PointAndFigure
 
       ' Multiplying by fSign lets one test serve both directions. Going up, the next box is taken
       ' while its price is at or below fData; going down, while it is at or above.
-      fSign = CSng(IIf(nDir = enuDirection.enuUp, 1.0F, -1.0F))
+      fSign = CSng(IIf(nDir = enuDirection.enuDirectionUp, 1.0F, -1.0F))
 
       'Is there another box in this column?
       Do While (((GetNextBox(nDir, fBoxMultiplier, nCurBox, nNextBox) - fData) * fSign) <= 0) AndAlso (Math.Abs(nCurBox) < MAX_BOXES)
@@ -923,10 +923,10 @@ Public NotInheritable Class CCalc_PointAndFigure
 
    Private Shared Function ReverseDirection(ByVal enuDir As enuDirection) As enuDirection
 
-      If enuDir = enuDirection.enuUp Then
-         Return enuDirection.enuDown
+      If enuDir = enuDirection.enuDirectionUp Then
+         Return enuDirection.enuDirectionDown
       Else
-         Return enuDirection.enuUp
+         Return enuDirection.enuDirectionUp
       End If
 
    End Function
@@ -956,7 +956,7 @@ Public NotInheritable Class CCalc_PointAndFigure
 
       Try
          'Which way we are going?
-         If nDir = enuDirection.enuUp Then
+         If nDir = enuDirection.enuDirectionUp Then
             ' nBox receives the adjacent box number, and the return value is that box's price.
             nBox = nOldBox + 1
          Else
@@ -1021,7 +1021,7 @@ Public NotInheritable Class CCalc_PointAndFigure
          Select Case oDP.Periodicity
             ' Intraday multipliers scale with bar compression. A multiplier of 1 at compression 5
             ' gives 1 * 5 / 420 * 2 = 0.0238, and compression 210 leaves it at 1.
-            Case enuPeriodicity.enuIntraday
+            Case enuPeriodicity.enuPeriodMinutes
                'Count by minutes
                Return fMultiplier * oDP.Compression / 420 * 2
             Case Else

@@ -11,9 +11,7 @@ Imports System.Runtime.InteropServices
 ''' per-slot averages. Every member with a Try logs and swallows the exceptions its filter accepts,
 ''' so a failing getter or function returns its type's default value instead of raising.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-Guid("4E72BF64-C7E1-48CA-B24C-D3E54C399FCC"), _
-ComClass("4E72BF64-C7E1-48CA-B24C-D3E54C399FCC", _
+<ComClass("4E72BF64-C7E1-48CA-B24C-D3E54C399FCC", _
         "D5C970B8-B581-4728-9463-7C9F2EFD3AFD")> _
 Public NotInheritable Class CCalc_SeasonalityModule
     Inherits CCalculationsBase
@@ -109,7 +107,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
         End Get
     End Property
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Const PROCEDURE As String = "ParameterName"
 
@@ -275,11 +273,11 @@ Public NotInheritable Class CCalc_SeasonalityModule
             Select Case nArrayIndex
 
                 Case 0
-                    ArrayType = enumCalculationArrayType.Plot
+                    ArrayType = enumCalculationArrayType.enuSingle
                     Exit Function
 
                 Case 1
-                    ArrayType = enumCalculationArrayType.Plot
+                    ArrayType = enumCalculationArrayType.enuSingle
                     Exit Function
 
                 Case Else

@@ -10,9 +10,7 @@ Imports VelnoMex.VTLanguage110.modLanguage
 ''' Single result series. Changing either GUID registers a new class or interface, so existing COM
 ''' clients stop resolving it.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None),
-Guid("0A156783-460D-4579-96C1-E8F941DB79AC"),
-ComClass("0A156783-460D-4579-96C1-E8F941DB79AC", "7CA140F0-65CA-4B1B-AE6C-2E5F45C67F6B")>
+<ComClass("0A156783-460D-4579-96C1-E8F941DB79AC", "7CA140F0-65CA-4B1B-AE6C-2E5F45C67F6B")>
 Public NotInheritable Class CCalc_SimpleMovAvg
   Inherits CCalculationsBase
 
@@ -117,7 +115,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     End Get
   End Property
 
-  Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+  Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
     Get
       Const sPROC As String = "ParameterName"
       Dim sNativeInfo As String = String.Empty
@@ -192,7 +190,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
         Select Case nIndex
           ' The defaults are a 14-bar average of the close price.
           Case 0 : ParameterValueDefault = 14
-          Case 1 : ParameterValueDefault = enuPrice.priClose
+          Case 1 : ParameterValueDefault = enuPrice.enuClose
 
           Case Else
             Throw New ArgumentOutOfRangeException(NameOf(nIndex), nIndex, "Invalid argument value to ParameterValueDefault()")
@@ -249,7 +247,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     Try
 
       Select Case nArrayIndex
-        Case 0 : ArrayType = CCalculationsBase.enumCalculationArrayType.SingleArray
+        Case 0 : ArrayType = CCalculationsBase.enumCalculationArrayType.enuSingle
         Case Else
           Throw New ArgumentOutOfRangeException(NameOf(nArrayIndex), nArrayIndex, "Invalid argument value to ArrayType()")
       End Select
@@ -370,7 +368,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       ' E_NOTIMPL is raised for every data kind other than Single arrays. If the filter catches
       ' it, the member returns its default value.
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
       ArrayIntegerData = Nothing
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -385,7 +383,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -400,7 +398,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -411,7 +409,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
       Const sPROC As String = "IntegerData Let"
 
       ' This setter has no Try block, so E_NOTIMPL always reaches the caller as an error.
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
@@ -422,7 +420,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -436,7 +434,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -451,7 +449,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -489,12 +487,12 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Select Case mnPriceType
 
-        Case enuPrice.priOpen : afData = oDP.ArrOpen
-        Case enuPrice.priHigh : afData = oDP.ArrHigh
-        Case enuPrice.priLow : afData = oDP.ArrLow
-        Case enuPrice.priClose : afData = oDP.ArrClose
-        Case enuPrice.priVolume : afData = oDP.ArrVolume
-        Case enuPrice.priOpenInt : afData = oDP.ArrOpenInt
+        Case enuPrice.enuOpen : afData = oDP.ArrOpen
+        Case enuPrice.enuHigh : afData = oDP.ArrHigh
+        Case enuPrice.enuLow : afData = oDP.ArrLow
+        Case enuPrice.enuClose : afData = oDP.ArrClose
+        Case enuPrice.enuVolume : afData = oDP.ArrVolume
+        Case enuPrice.enuOpenInterest : afData = oDP.ArrOpenInt
 
         ' Unrecognised price types fall back to the close series rather than failing.
         Case Else : afData = oDP.ArrClose
@@ -541,7 +539,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -555,7 +553,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -586,7 +584,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -597,7 +595,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Const sPROC As String = "DateData Let"
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
@@ -608,7 +606,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -622,7 +620,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
     Try
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
       ArrayDateData = Nothing
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -638,7 +636,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
         StringValue = ""
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -649,7 +647,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     Set(ByVal Value As String)
       Const sPROC As String = "StringValue Let"
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
@@ -661,7 +659,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -672,7 +670,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Const sPROC As String = "BooleanValue Let"
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
@@ -684,7 +682,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -694,7 +692,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     Set(ByVal Value As Date)
       Const sPROC As String = "DateValue Let"
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property
@@ -706,7 +704,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
 
       Try
 
-        Err.Raise(HResultEnum.E_NOTIMPL)
+        Err.Raise(E_NOTIMPL)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -716,7 +714,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
     Set(ByVal Value As Double)
       Const sPROC As String = "DateValue Let"
 
-      Err.Raise(HResultEnum.E_NOTIMPL)
+      Err.Raise(E_NOTIMPL)
 
     End Set
   End Property

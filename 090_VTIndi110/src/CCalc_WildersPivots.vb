@@ -199,7 +199,7 @@ Public NotInheritable Class CCalc_WildersPivots
     '
     ' Returns           : String
     '**********************************************************************
-    Public Overrides ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
         Get
             Const csFUNC As String = "ParameterName_Get"
             Dim sSource As String = String.Empty

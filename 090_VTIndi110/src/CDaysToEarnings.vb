@@ -20,7 +20,7 @@ Public NotInheritable Class CDaysToEarnings
             Dim afDaysToEndEarningsCycle() As Single
 
             'Call indicator calculation routine
-            afDaysToEndEarningsCycle = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.eDaysToEndEarningsCycle)
+            afDaysToEndEarningsCycle = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.enuDaysToEarnings)
 
             'Plot results in passed chart
             If afDaysToEndEarningsCycle IsNot Nothing Then
@@ -74,7 +74,7 @@ Public NotInheritable Class CDaysToEarnings
 
             'Call indicator calculation routine
             With oDP
-                afLongIndicator = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.eDaysToEndEarningsCycle)
+                afLongIndicator = oDP.ArrFundamentalsSingle(enuFundamentalHistoricalField.enuDaysToEarnings)
                 'Results are only stored in the afLongIndicator sub-array, so assign the same
                 'values to the afShortIndicator array by reference...
                 afShortIndicator = afLongIndicator

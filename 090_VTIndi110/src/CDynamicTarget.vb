@@ -15,6 +15,15 @@ Public NotInheritable Class CDynamicTarget
 
 #Region " Data Members "
 
+    ''' <summary>
+    ''' Display lines drawn by their own index: the swing marks and the time projection lines
+    ''' (lines 1 to 4 are the cycle, the long and short targets and the loss).
+    ''' </summary>
+    Private Enum enuTargetLines
+        eUper1 = 0
+        eConfirmLine = 5
+    End Enum
+
 #End Region    'Data Members
 
 #Region " Override Functions "
@@ -50,7 +59,7 @@ Public NotInheritable Class CDynamicTarget
             '****
             '** Return if there is nothing to Plot
             '****
-            If goGlobals.Mode = enuMode.eBackTestPF Then Exit Sub
+            If goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE Then Exit Sub
 
             ' This requires oDP to be a COTDPBase; DirectCast throws otherwise. Nothing is drawn
             ' in eBackTestPF mode.
@@ -91,7 +100,7 @@ Public NotInheritable Class CDynamicTarget
 
         nTargetMode = CType(ParameterValue(0), enuTargetMode)
         ' Parameter 0 selects the mode. eNone draws nothing and returns False.
-        If CInt(nTargetMode) = enuTargetMode.eNone Then Exit Function
+        If CInt(nTargetMode) = enuTargetMode.enuNone Then Exit Function
 
         DoDynamicTarget(oDP, oIndicators, oPlot, nTargetMode)
 
@@ -108,10 +117,10 @@ Public NotInheritable Class CDynamicTarget
     Private Sub CalculateTarget(ByVal bTarget As Boolean, ByVal fTarget As Single, ByVal nAvgX As Integer, ByVal fAvgY As Single, ByVal nTargetMode As enuTargetMode, ByVal nX As Integer, ByVal fY As Single, ByVal fLossRatio As Single, ByRef nXT As Integer, ByRef fYT As Single, ByRef fLoss As Single)
 
         If bTarget Then
-            If nTargetMode = enuTargetMode.eLong Then
+            If nTargetMode = enuTargetMode.enuLong Then
                 fYT = fY + fTarget / 100 * fAvgY
                 fLoss = fY - (fTarget / 100 * fYT * fLossRatio)
-            ElseIf nTargetMode = enuTargetMode.eShort Then
+            ElseIf nTargetMode = enuTargetMode.enuShort Then
                 fYT = fY - fTarget / 100 * fAvgY
                 fLoss = fY + (fTarget / 100 * fYT * fLossRatio)
             End If
@@ -149,7 +158,7 @@ Public NotInheritable Class CDynamicTarget
         '****
         If bTarget Then
 
-            If nTargetMode = enuTargetMode.eLong Then
+            If nTargetMode = enuTargetMode.enuLong Then
                 fYT = fY + fTarget / 100 * fAvgY
                 ' The stop is anchored to the start price fY when all three targets are on and
                 ' this is target 3 with no stop drawn yet, or when the last pivot direction is not
@@ -171,7 +180,7 @@ Public NotInheritable Class CDynamicTarget
 
                 nColor = 2
 
-            ElseIf nTargetMode = enuTargetMode.eShort Then
+            ElseIf nTargetMode = enuTargetMode.enuShort Then
                 fYT = fY - fTarget / 100 * fAvgY
                 If (bAllTargetsEnabled AndAlso (nTarget = 3) AndAlso (Not bLossPlotted)) OrElse (nPivotType <> 1) Then
                     nTemp = True
@@ -210,7 +219,7 @@ Public NotInheritable Class CDynamicTarget
                 ' A stop is drawn only while the close has not yet reached this target.
                 ' bLossPlotted is ByRef and shared by the three target calls, so it changes the
                 ' stop anchoring of target 3.
-                If CBool(IIf(nTargetMode = enuTargetMode.eLong, (fClose < fYT), (fClose > fYT))) Then
+                If CBool(IIf(nTargetMode = enuTargetMode.enuLong, (fClose < fYT), (fClose > fYT))) Then
                     oPlot.PlotPriceLine(nEndRec, fClose, nEndRec, fLoss, ArrLineColor(4), ArrLineStyle(4), ArrLineWidth(4))
                     ' The horizontal stop line runs to the target's bar, but always at least 5
                     ' bars past the last record.
@@ -229,20 +238,20 @@ Public NotInheritable Class CDynamicTarget
     Private Function GetLastRec(ByVal oDP As CNSDPBase) As Integer
         If oDP Is Nothing OrElse oDP.NumRec <= 0 Then Return -1
 
-        If goGlobals.Mode = enuMode.eBackTestOT Or _
-           goGlobals.Mode = enuMode.eAutoOpt Or _
-           goGlobals.Mode = enuMode.eBackTestPF Or _
-           goGlobals.Mode = enuMode.eUserOpt Then
+        If goGlobals.Mode = enuMode.SIMULATION_MODE Or _
+           goGlobals.Mode = enuMode.AUTO_MODE Or _
+           goGlobals.Mode = enuMode.HOT_STRATEGY_FINDER_MODE Or _
+           goGlobals.Mode = enuMode.REAL_MODE Then
 
             GetLastRec = oDP.NumRec - 1
 
-        ElseIf goGlobals.Mode = enuMode.eLab Then
+        ElseIf goGlobals.Mode = enuMode.LAB_MODE Then
 
-            GetLastRec = oDP.FindRecordByDate(goGlobals.LabMarketDate)
+            GetLastRec = oDP.FindRecordByDate(goGlobals.OT_Now())
 
-        ElseIf goGlobals.Mode = enuMode.eGame Then
+        ElseIf goGlobals.Mode = enuMode.GAME_MODE Then
 
-            GetLastRec = oDP.FindRecordByDate(goGlobals.GameMarketDate)
+            GetLastRec = oDP.FindRecordByDate(goGlobals.OT_Now())
 
         Else
 
@@ -342,7 +351,7 @@ Public NotInheritable Class CDynamicTarget
         '****
         ReDim anPivotEnd(oDP.NumRec - 1), anLenght(oDP.NumRec - 1), anSwingCount(oDP.NumRec - 1), anSwingHighX(oDP.NumRec - 1), anSwingLowX(oDP.NumRec - 1), afSwingHigh(oDP.NumRec - 1), afSwingLow(oDP.NumRec - 1), abSwingHigh(oDP.NumRec - 1)
         oCalcDP = oDP
-        oCalc = oCalcDP.GetDPCalculation(enuDPCalculationType.eWildersPivots, CType(-1, enuTerm), New Single() {nPivotStrength, nPivotCount, fLossAverage})
+        oCalc = oCalcDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationWildersPivots, CType(-1, enuTerm), New Single() {nPivotStrength, nPivotCount, fLossAverage})
         ' The pivot calculation is rerun when its array does not cover every record. If it still
         ' does not match, nothing is drawn.
         If oCalc.ArrayNumRec(0) <> oDP.NumRec Then oCalc.Calculate(oCalcDP, 0)
@@ -391,9 +400,9 @@ Public NotInheritable Class CDynamicTarget
         Select Case CInt(nTargetMode)
             ' nSum holds whatever the last pivot read in the scan left. A value of 1 selects long;
             ' anything else selects short.
-            Case enuTargetMode.eReverseLongShort : nCurrTargetMode = CType(IIf(nSum = 1, enuTargetMode.eLong, enuTargetMode.eShort), enuTargetMode)
-            Case enuTargetMode.eLong : nCurrTargetMode = enuTargetMode.eLong
-            Case enuTargetMode.eShort : nCurrTargetMode = enuTargetMode.eShort
+            Case enuTargetMode.enuAuto : nCurrTargetMode = CType(IIf(nSum = 1, enuTargetMode.enuLong, enuTargetMode.enuShort), enuTargetMode)
+            Case enuTargetMode.enuLong : nCurrTargetMode = enuTargetMode.enuLong
+            Case enuTargetMode.enuShort : nCurrTargetMode = enuTargetMode.enuShort
         End Select
 
 
@@ -434,13 +443,13 @@ Public NotInheritable Class CDynamicTarget
                     End If
                     ' In one-sided mode, high swings feed short targets and low swings feed long
                     ' targets; two-sided mode uses every swing.
-                    If bPivotsTwoSided OrElse CBool(IIf(abSwingHigh(X), nTargetMode = enuTargetMode.eShort, nTargetMode = enuTargetMode.eLong)) Then
+                    If bPivotsTwoSided OrElse CBool(IIf(abSwingHigh(X), nTargetMode = enuTargetMode.enuShort, nTargetMode = enuTargetMode.enuLong)) Then
                         nAvgX += Math.Abs(anSwingLowX(X) - anSwingHighX(X))
                         ' For the latest swing, when its side matches the current mode, its height
                         ' is measured to the extreme reached since it, not to its own opposite
                         ' end.
-                        If (anPivotEnd(X) = (nPivotCounterH + nPivotCounterL)) AndAlso TIIf(nCurrTargetMode = enuTargetMode.eLong, abSwingHigh(X), Not abSwingHigh(X)) Then
-                            If nCurrTargetMode = enuTargetMode.eLong Then
+                        If (anPivotEnd(X) = (nPivotCounterH + nPivotCounterL)) AndAlso TIIf(nCurrTargetMode = enuTargetMode.enuLong, abSwingHigh(X), Not abSwingHigh(X)) Then
+                            If nCurrTargetMode = enuTargetMode.enuLong Then
                                 fAvgY += Math.Abs(afSwingHigh(X) - afTempLow(nLastRec))
                             Else
                                 fAvgY += Math.Abs(afTempHigh(nLastRec) - afSwingLow(X))
@@ -452,7 +461,7 @@ Public NotInheritable Class CDynamicTarget
                         nCount += 1
                     End If
                     If Not bPivotsTwoSided Then
-                        If (anPivotEnd(X) = (nPivotCounterH + nPivotCounterL)) AndAlso TIIf(nCurrTargetMode = enuTargetMode.eLong, abSwingHigh(X), Not abSwingHigh(X)) Then
+                        If (anPivotEnd(X) = (nPivotCounterH + nPivotCounterL)) AndAlso TIIf(nCurrTargetMode = enuTargetMode.enuLong, abSwingHigh(X), Not abSwingHigh(X)) Then
                             If abSwingHigh(X) Then
                                 nAvgXH += Math.Abs(anSwingLowX(X) - anSwingHighX(X))
                                 fAvgYH += Math.Abs(afSwingHigh(X) - afTempLow(X))
@@ -494,9 +503,9 @@ Public NotInheritable Class CDynamicTarget
                         ' endpoint's price.
                         nCurrYT = Math.Max(anSwingLowX(X), anSwingHighX(X))
                         fTemp2 = CSng(IIf((anSwingLowX(X) > anSwingHighX(X)), afSwingLow(X), afSwingHigh(X)))
-                        If nTargetMode = enuTargetMode.eReverseLongShort Then
-                            If (nSum = -1 AndAlso nCurrTargetMode = enuTargetMode.eLong) OrElse (nSum = 1 AndAlso nCurrTargetMode = enuTargetMode.eShort) Then
-                                If nCurrTargetMode = enuTargetMode.eLong Then
+                        If nTargetMode = enuTargetMode.enuAuto Then
+                            If (nSum = -1 AndAlso nCurrTargetMode = enuTargetMode.enuLong) OrElse (nSum = 1 AndAlso nCurrTargetMode = enuTargetMode.enuShort) Then
+                                If nCurrTargetMode = enuTargetMode.enuLong Then
                                     nTemp = nLastPivotYL
                                     fTemp = afTempLow(nLastRec)
                                 Else
@@ -512,11 +521,11 @@ Public NotInheritable Class CDynamicTarget
                                 fAvgY = CSng(IIf(nSum = 1, fAvgYH, fAvgYL))
                             End If
                         Else
-                            If (nSum = 1 AndAlso nTargetMode = enuTargetMode.eLong) OrElse (nSum = -1 AndAlso nTargetMode = enuTargetMode.eShort) Then
+                            If (nSum = 1 AndAlso nTargetMode = enuTargetMode.enuLong) OrElse (nSum = -1 AndAlso nTargetMode = enuTargetMode.enuShort) Then
                                 nTemp = nCurrYT
                                 fTemp = fTemp2
-                            ElseIf (nSum = -1 AndAlso nTargetMode = enuTargetMode.eLong) OrElse (nSum = 1 AndAlso nTargetMode = enuTargetMode.eShort) Then
-                                If nCurrTargetMode = enuTargetMode.eLong Then
+                            ElseIf (nSum = -1 AndAlso nTargetMode = enuTargetMode.enuLong) OrElse (nSum = 1 AndAlso nTargetMode = enuTargetMode.enuShort) Then
+                                If nCurrTargetMode = enuTargetMode.enuLong Then
                                     nTemp = nLastPivotYL
                                     fTemp = afTempLow(nLastRec)
                                 Else
@@ -526,11 +535,11 @@ Public NotInheritable Class CDynamicTarget
                             End If
                         End If
                         If Not bPivotsTwoSided Then
-                            If nCurrTargetMode = enuTargetMode.eLong Then
+                            If nCurrTargetMode = enuTargetMode.enuLong Then
                                 nAvgX = nAvgXH
                                 fAvgY = fAvgYH
                                 fAvgSwing = fAvgSwingH
-                            ElseIf nCurrTargetMode = enuTargetMode.eShort Then
+                            ElseIf nCurrTargetMode = enuTargetMode.enuShort Then
                                 nAvgX = nAvgXL
                                 fAvgY = fAvgYL
                                 fAvgSwing = fAvgSwingL
@@ -539,16 +548,16 @@ Public NotInheritable Class CDynamicTarget
 
                         If bTarget1l Or bTarget2L Or bTarget3L Then
                             Select Case CInt(nTargetMode)
-                                Case enuTargetMode.eNone
-                                Case enuTargetMode.eLong
-                                    Call PlotTarget(bTarget1l, fTargetWidth1L, 1, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                    Call PlotTarget(bTarget2L, fTargetWidth2L, 2, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                    Call PlotTarget(bTarget3L, fTargetWidth3L, 3, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                Case enuTargetMode.eShort
-                                    Call PlotTarget(bTarget1l, fTargetWidth1L, 1, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                    Call PlotTarget(bTarget2L, fTargetWidth2L, 2, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                    Call PlotTarget(bTarget3L, fTargetWidth3L, 3, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.eShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
-                                Case enuTargetMode.eReverseLongShort
+                                Case enuTargetMode.enuNone
+                                Case enuTargetMode.enuLong
+                                    Call PlotTarget(bTarget1l, fTargetWidth1L, 1, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                    Call PlotTarget(bTarget2L, fTargetWidth2L, 2, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                    Call PlotTarget(bTarget3L, fTargetWidth3L, 3, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuLong, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                Case enuTargetMode.enuShort
+                                    Call PlotTarget(bTarget1l, fTargetWidth1L, 1, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                    Call PlotTarget(bTarget2L, fTargetWidth2L, 2, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                    Call PlotTarget(bTarget3L, fTargetWidth3L, 3, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, enuTargetMode.enuShort, nSum, nTemp, fTemp, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
+                                Case enuTargetMode.enuAuto
                                     Call CalculateTarget(bTarget1l, fTargetWidth1L, nAvgX, fAvgY, nCurrTargetMode, nTemp, fTemp, fLossRatio, nNewXT1, fNewYT1, fLossL1)
                                     Call CalculateTarget(bTarget2L, fTargetWidth2L, nAvgX, fAvgY, nCurrTargetMode, nTemp, fTemp, fLossRatio, nNewXT2, fNewYT2, fLossL2)
                                     Call CalculateTarget(bTarget3L, fTargetWidth3L, nAvgX, fAvgY, nCurrTargetMode, nTemp, fTemp, fLossRatio, nNewXT3, fNewYT3, fLossL3)
@@ -556,13 +565,13 @@ Public NotInheritable Class CDynamicTarget
                                     ' Select Case True takes the first enabled target in the order
                                     ' 3, 2, 1. The direction is reversed only when the close is
                                     ' already beyond that target.
-                                    If nCurrTargetMode = enuTargetMode.eLong Then
+                                    If nCurrTargetMode = enuTargetMode.enuLong Then
                                         Select Case True
                                             Case bTarget3L : bPivotPointStartFound = afClose(nLastRec) > fNewYT3
                                             Case bTarget2L : bPivotPointStartFound = afClose(nLastRec) > fNewYT2
                                             Case bTarget1l : bPivotPointStartFound = afClose(nLastRec) > fNewYT1
                                         End Select
-                                    ElseIf nCurrTargetMode = enuTargetMode.eShort Then
+                                    ElseIf nCurrTargetMode = enuTargetMode.enuShort Then
                                         Select Case True
                                             Case bTarget3L : bPivotPointStartFound = afClose(nLastRec) < fNewYT3
                                             Case bTarget2L : bPivotPointStartFound = afClose(nLastRec) < fNewYT2
@@ -576,14 +585,14 @@ Public NotInheritable Class CDynamicTarget
                                         ' eReverseLongShort, so it recurses at most one level.
                                         ' Returning here means this call draws no cycle, time grid
                                         ' or arrow; the recursive call draws its own.
-                                        Call DoDynamicTarget(oDP, oIndicators, oPlot, CType(IIf(nSum = 1, enuTargetMode.eShort, enuTargetMode.eLong), enuTargetMode))
+                                        Call DoDynamicTarget(oDP, oIndicators, oPlot, CType(IIf(nSum = 1, enuTargetMode.enuShort, enuTargetMode.enuLong), enuTargetMode))
                                         Return True
                                     End If
                                     ' nTargetMode is narrowed to a plain direction, so the arrow
                                     ' block at the end draws for reversing mode as well. Targets
                                     ' are then drawn from the swing end (nCurrYT, fTemp2), not
                                     ' from nTemp/fTemp.
-                                    nTargetMode = CType(IIf(nSum = 1, enuTargetMode.eLong, enuTargetMode.eShort), enuTargetMode)
+                                    nTargetMode = CType(IIf(nSum = 1, enuTargetMode.enuLong, enuTargetMode.enuShort), enuTargetMode)
 
                                     Call PlotTarget(bTarget1l, fTargetWidth1L, 1, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, nTargetMode, nSum, nCurrYT, fTemp2, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
                                     Call PlotTarget(bTarget2L, fTargetWidth2L, 2, nAvgX, fAvgY, afClose(nLastRec), nLastRec, fLossRatio, nTargetMode, nSum, nCurrYT, fTemp2, bPlot3rdTarget, bLoss, bLossPlotted, False, bDoTranscendental, oDP, oPlot)
@@ -593,15 +602,15 @@ Public NotInheritable Class CDynamicTarget
                         ' The cycle line is a 100% target over the average swing size. It always
                         ' gets a time projection and never a stop, and the False literal keeps
                         ' bLossPlotted unchanged. PlotTarget draws nothing when bCycle is False.
-                        Call PlotTarget(bCycle, 100, -1, nAvgX, fAvgSwing, afClose(nLastRec), nLastRec, fLossRatio, CType(IIf(nSum = 1, enuTargetMode.eLong, enuTargetMode.eShort), enuTargetMode), nSum, nCurrYT, fTemp2, True, False, False, True, False, oDP, oPlot)
+                        Call PlotTarget(bCycle, 100, -1, nAvgX, fAvgSwing, afClose(nLastRec), nLastRec, fLossRatio, CType(IIf(nSum = 1, enuTargetMode.enuLong, enuTargetMode.enuShort), enuTargetMode), nSum, nCurrYT, fTemp2, True, False, False, True, False, oDP, oPlot)
                         If bTimeProjection Then
                             ' Nine horizontal lines at eighths of fAvgY, each nAvgX bars long.
                             ' Example: fAvgY 16 gives steps of 2.
                             For nCounter As Integer = 0 To 8
-                                If nTargetMode = enuTargetMode.eLong AndAlso nSum < 0 Then
+                                If nTargetMode = enuTargetMode.enuLong AndAlso nSum < 0 Then
                                     nNewXTS = CInt(nTemp + nAvgX / 8 * nCounter)
                                     fNewYTS = fTemp + fAvgY / 8 * nCounter
-                                ElseIf nTargetMode = enuTargetMode.eShort AndAlso nSum > 0 Then
+                                ElseIf nTargetMode = enuTargetMode.enuShort AndAlso nSum > 0 Then
                                     nNewXTS = CInt(nTemp + nAvgX / 8 * nCounter)
                                     fNewYTS = fTemp - fAvgY / 8 * nCounter
                                 Else
@@ -627,12 +636,12 @@ Public NotInheritable Class CDynamicTarget
         If bTarget1l OrElse bTarget2L OrElse bTarget3L Then
             ' The entry arrow goes below the low for long and above the high for short.
             Select Case CInt(nTargetMode)
-                Case enuTargetMode.eNone
-                Case enuTargetMode.eLong
+                Case enuTargetMode.enuNone
+                Case enuTargetMode.enuLong
                     oPlot.PlotPriceArrow(nLastRec, afLow(nLastRec), True, ArrLineColor(2))
-                Case enuTargetMode.eShort
+                Case enuTargetMode.enuShort
                     oPlot.PlotPriceArrow(nLastRec, afHigh(nLastRec), False, ArrLineColor(3))
-                Case enuTargetMode.eReverseLongShort
+                Case enuTargetMode.enuAuto
             End Select
         End If
 

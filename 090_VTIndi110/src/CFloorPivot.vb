@@ -118,47 +118,47 @@ Public Class CFloorPivot
                     FloorPivotLevels(fHigh, fLow, fClose, fRes1, fRes2, fRes3, fRes4, fSup1, fSup2, fSup3, fSup4, fCenter, fBottom, fTop)
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.ResistLevel1) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fRes1, enuBarPos.enuClose, nPosEnd, fRes1, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fRes1, enuBarPos.enuBarPosRight, nPosEnd, fRes1, enuBarPos.enuBarPosLeft, _
                                 manLineColor(0), LineStyle(0), LineWidth(0))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.ResistLevel2) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fRes2, enuBarPos.enuClose, nPosEnd, fRes2, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fRes2, enuBarPos.enuBarPosRight, nPosEnd, fRes2, enuBarPos.enuBarPosLeft, _
                                 manLineColor(1), LineStyle(1), LineWidth(1))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.ResistLevel3) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fRes3, enuBarPos.enuClose, nPosEnd, fRes3, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fRes3, enuBarPos.enuBarPosRight, nPosEnd, fRes3, enuBarPos.enuBarPosLeft, _
                                 manLineColor(2), LineStyle(2), LineWidth(2))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.ResistLevel4) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fRes4, enuBarPos.enuClose, nPosEnd, fRes4, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fRes4, enuBarPos.enuBarPosRight, nPosEnd, fRes4, enuBarPos.enuBarPosLeft, _
                                 manLineColor(3), LineStyle(3), LineWidth(3))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.SupportLevel1) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fSup1, enuBarPos.enuClose, nPosEnd, fSup1, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fSup1, enuBarPos.enuBarPosRight, nPosEnd, fSup1, enuBarPos.enuBarPosLeft, _
                                 manLineColor(4), LineStyle(4), LineWidth(4))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.SupportLevel2) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fSup2, enuBarPos.enuClose, nPosEnd, fSup2, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fSup2, enuBarPos.enuBarPosRight, nPosEnd, fSup2, enuBarPos.enuBarPosLeft, _
                                 manLineColor(5), LineStyle(5), LineWidth(5))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.SupportLevel3) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fSup3, enuBarPos.enuClose, nPosEnd, fSup3, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fSup3, enuBarPos.enuBarPosRight, nPosEnd, fSup3, enuBarPos.enuBarPosLeft, _
                                 manLineColor(6), LineStyle(6), LineWidth(6))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.SupportLevel4) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fSup4, enuBarPos.enuClose, nPosEnd, fSup4, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fSup4, enuBarPos.enuBarPosRight, nPosEnd, fSup4, enuBarPos.enuBarPosLeft, _
                                 manLineColor(7), LineStyle(7), LineWidth(7))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.CenterPivot) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fCenter, enuBarPos.enuClose, nPosEnd, fCenter, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fCenter, enuBarPos.enuBarPosRight, nPosEnd, fCenter, enuBarPos.enuBarPosLeft, _
                                 manLineColor(8), LineStyle(8), LineWidth(8))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.BottomPivot) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fBottom, enuBarPos.enuClose, nPosEnd, fBottom, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fBottom, enuBarPos.enuBarPosRight, nPosEnd, fBottom, enuBarPos.enuBarPosLeft, _
                             manLineColor(9), LineStyle(9), LineWidth(9))
 
                     If CheckFloorLevel(nLevel, enuFloorPivotLevel.TopPivot) Then _
-                        oPlot.PlotPriceLineEx(nPosOpen, fTop, enuBarPos.enuClose, nPosEnd, fTop, enuBarPos.enuOpen, _
+                        oPlot.PlotPriceLineEx(nPosOpen, fTop, enuBarPos.enuBarPosRight, nPosEnd, fTop, enuBarPos.enuBarPosLeft, _
                             manLineColor(10), LineStyle(10), LineWidth(10))
                 End If
 
@@ -306,18 +306,18 @@ Public Class CFloorPivot
         dt = oDP.Date(nStartRec)
 
         Select Case oDP.Periodicity
-            Case enuPeriodicity.Intraday
+            Case enuPeriodicity.enuPeriodMinutes
                 ' Moves the date to its period's close, so that NextTradeDate gives the open of
                 ' the following period.
                 dt = oDP.TradePeriod(oDP.Periodicity, oDP.Compression).MakeCloseDate(dt)
-            Case enuPeriodicity.Monthly
+            Case enuPeriodicity.enuPeriodMonthly
                 ' Last second of the month. For example, 14 Mar 10:00 becomes 1 Mar, then 1 Apr,
                 ' then 31 Mar 23:59:59.
                 dt = dt.Date
                 dt = dt.AddDays(-(dt.Day - 1))
                 dt = dt.AddMonths(1)
                 dt = dt.AddSeconds(-1)
-            Case enuPeriodicity.Yearly
+            Case enuPeriodicity.enuPeriodYearly
                 ' Last second of the year, built the same way from the first day of the year.
                 dt = dt.Date
                 dt = dt.AddDays(-(dt.DayOfYear - 1))
@@ -361,11 +361,11 @@ Public Class CFloorPivot
         dt = oDP.Date(nStartRec)
 
         Select Case oDP.Periodicity
-            Case enuPeriodicity.Monthly
+            Case enuPeriodicity.enuPeriodMonthly
                 ' Rewinds to the first day of the month or year, so that MakeOpenDate gives the
                 ' open of that whole period.
                 dt = dt.AddDays(-(dt.Day - 1))
-            Case enuPeriodicity.Yearly
+            Case enuPeriodicity.enuPeriodYearly
                 dt = dt.AddDays(-(dt.DayOfYear - 1))
         End Select
 

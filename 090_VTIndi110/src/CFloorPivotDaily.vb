@@ -118,47 +118,47 @@ Public Class CFloorPivotDaily
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.ResistLevel1) Then
                         ' Line slots: 0 to 3 are R1 to R4, 4 to 7 are S1 to S4, 8 is the
                         ' centre, 9 the bottom and 10 the top pivot.
-                        oPlot.PlotPriceLineEx(nActOpen, fR1, enuBarPos.Left, nEndBar, fR1, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fR1, enuBarPos.enuBarPosLeft, nEndBar, fR1, enuBarPos.enuBarPosRight, _
                         manLineColor(0), Me.LineStyle(0), Me.LineWidth(0))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.ResistLevel2) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fR2, enuBarPos.Left, nEndBar, fR2, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fR2, enuBarPos.enuBarPosLeft, nEndBar, fR2, enuBarPos.enuBarPosRight, _
                         manLineColor(1), Me.LineStyle(1), Me.LineWidth(1))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.ResistLevel3) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fR3, enuBarPos.Left, nEndBar, fR3, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fR3, enuBarPos.enuBarPosLeft, nEndBar, fR3, enuBarPos.enuBarPosRight, _
                         manLineColor(2), Me.LineStyle(2), Me.LineWidth(2))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.ResistLevel4) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fR4, enuBarPos.Left, nEndBar, fR4, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fR4, enuBarPos.enuBarPosLeft, nEndBar, fR4, enuBarPos.enuBarPosRight, _
                         manLineColor(3), Me.LineStyle(3), Me.LineWidth(3))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.SupportLevel1) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fS1, enuBarPos.Left, nEndBar, fS1, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fS1, enuBarPos.enuBarPosLeft, nEndBar, fS1, enuBarPos.enuBarPosRight, _
                         manLineColor(4), Me.LineStyle(4), Me.LineWidth(4))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.SupportLevel2) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fS2, enuBarPos.Left, nEndBar, fS2, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fS2, enuBarPos.enuBarPosLeft, nEndBar, fS2, enuBarPos.enuBarPosRight, _
                         manLineColor(5), Me.LineStyle(5), Me.LineWidth(5))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.SupportLevel3) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fS3, enuBarPos.Left, nEndBar, fS3, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fS3, enuBarPos.enuBarPosLeft, nEndBar, fS3, enuBarPos.enuBarPosRight, _
                         manLineColor(6), Me.LineStyle(6), Me.LineWidth(6))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.SupportLevel4) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fS4, enuBarPos.Left, nEndBar, fS4, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fS4, enuBarPos.enuBarPosLeft, nEndBar, fS4, enuBarPos.enuBarPosRight, _
                         manLineColor(7), Me.LineStyle(7), Me.LineWidth(7))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.CenterPivot) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fP, enuBarPos.Left, nEndBar, fP, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fP, enuBarPos.enuBarPosLeft, nEndBar, fP, enuBarPos.enuBarPosRight, _
                         manLineColor(8), Me.LineStyle(8), Me.LineWidth(8))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.BottomPivot) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fB, enuBarPos.Left, nEndBar, fB, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fB, enuBarPos.enuBarPosLeft, nEndBar, fB, enuBarPos.enuBarPosRight, _
                         manLineColor(9), Me.LineStyle(9), Me.LineWidth(9))
                     End If
                     If CheckFloorLevel(nShowLevel, enuFloorPivotLevel.TopPivot) Then
-                        oPlot.PlotPriceLineEx(nActOpen, fT, enuBarPos.Left, nEndBar, fT, enuBarPos.Right, _
+                        oPlot.PlotPriceLineEx(nActOpen, fT, enuBarPos.enuBarPosLeft, nEndBar, fT, enuBarPos.enuBarPosRight, _
                         manLineColor(10), Me.LineStyle(10), Me.LineWidth(10))
                     End If
                 End If
@@ -321,10 +321,10 @@ Public Class CFloorPivotDaily
             Dim dMark As Date = oDP.Date(nStartRec)
 
             Select Case oDP.Periodicity
-                Case enuPeriodicity.Intraday
+                Case enuPeriodicity.enuPeriodMinutes
                     'set to end of current trade session
                     dMark = oDP.TradePeriod(oDP.Periodicity, oDP.Compression).MakeCloseDate(dMark)
-                Case enuPeriodicity.Daily
+                Case enuPeriodicity.enuPeriodDaily
                     'set to end of this month
                     dMark = dMark.Date
                     ' Example: a bar on the 17th goes back 16 days to the 1st, forward one
@@ -332,7 +332,7 @@ Public Class CFloorPivotDaily
                     dMark = dMark.AddDays(-(dMark.Day - 1))
                     dMark = dMark.AddMonths(1)
                     dMark = dMark.AddSeconds(-1)
-                Case enuPeriodicity.Weekly
+                Case enuPeriodicity.enuPeriodWeekly
                     'set to end of this year
                     dMark = dMark.Date
                     ' The same steps for the year: back to its first day, forward one year,
@@ -377,12 +377,12 @@ Public Class CFloorPivotDaily
             dMark = oDP.Date(nStartRec)
 
             Select Case oDP.Periodicity
-                Case enuPeriodicity.Intraday
+                Case enuPeriodicity.enuPeriodMinutes
                     'do nothing
-                Case enuPeriodicity.Daily
+                Case enuPeriodicity.enuPeriodDaily
                     'set to the beginning of the month
                     dMark = dMark.AddDays(-(dMark.Day - 1))
-                Case enuPeriodicity.Weekly
+                Case enuPeriodicity.enuPeriodWeekly
                     'set to the beginning of the year
                     dMark = dMark.AddDays(-(dMark.DayOfYear - 1))
             End Select
@@ -469,16 +469,16 @@ Public Class CFloorPivotDaily
             Dim dMark As Date = oDP.Date(nStartRec)
 
             Select Case oDP.Periodicity
-                Case enuPeriodicity.Intraday
+                Case enuPeriodicity.enuPeriodMinutes
                     'set to end of current trade session
                     dMark = oDP.TradePeriod(oDP.Periodicity, oDP.Compression).MakeCloseDate(dMark)
-                Case enuPeriodicity.Daily
+                Case enuPeriodicity.enuPeriodDaily
                     'set to end of this month
                     dMark = dMark.Date
                     dMark = dMark.AddDays(-(dMark.Day - 1))
                     dMark = dMark.AddMonths(1)
                     dMark = dMark.AddSeconds(-1)
-                Case enuPeriodicity.Weekly
+                Case enuPeriodicity.enuPeriodWeekly
                     'set to end of this year
                     dMark = dMark.Date
                     dMark = dMark.AddDays(-(dMark.DayOfYear - 1))
@@ -521,12 +521,12 @@ Public Class CFloorPivotDaily
         dMark = oDP.Date(nStartRec)
 
         Select Case oDP.Periodicity
-            Case enuPeriodicity.Intraday
+            Case enuPeriodicity.enuPeriodMinutes
                 'do nothing
-            Case enuPeriodicity.Daily
+            Case enuPeriodicity.enuPeriodDaily
                 'set to the beginning of the month
                 dMark = dMark.AddDays(-(dMark.Day - 1))
-            Case enuPeriodicity.Weekly
+            Case enuPeriodicity.enuPeriodWeekly
                 'set to the beginning of the year
                 dMark = dMark.AddDays(-(dMark.DayOfYear - 1))
         End Select
@@ -582,7 +582,7 @@ Public Class CFloorPivotDaily
             'Get the previous month's high and low
 
             'Get daily dp
-            oDp2 = oDP.GetDP(enuDPConfirmation.CurrentOnly, enuPeriodicity.Daily, 1)
+            oDp2 = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 
             dMark = oDP.Date(nStartBar).Date
             If dMark = Nothing OrElse oDp2 Is Nothing Then

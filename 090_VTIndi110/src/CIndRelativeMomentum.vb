@@ -35,7 +35,7 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
             Dim iPeriods As Integer = mafParamValue(0)
             Dim sSymbol As String = ParameterValueString(1)
             ' Only daily, non time-based series are handled. Any other periodicity draws nothing.
-            If (oDP.Periodicity <> ePeriodicity.Day) Or oDP.Period.TimeBased = True Then Exit Sub
+            If (oDP.Periodicity <> enuPeriodicity.enuPeriodDaily) Or oDP.Period.TimeBased = True Then Exit Sub
 
             If iPeriods = 0 Then
                 If CalculateMultiTimeframe(oDP, oIndicators, sSymbol, afValues) = True Then
@@ -63,7 +63,7 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
             Dim iPeriods As Integer = mafParamValue(0)
             Dim sSymbol As String = ParameterValueString(1)
             ' Other periodicities report no filter data rather than an empty array.
-            If (oDP.Periodicity <> ePeriodicity.Day) Or oDP.Period.TimeBased = True Then Return False
+            If (oDP.Periodicity <> enuPeriodicity.enuPeriodDaily) Or oDP.Period.TimeBased = True Then Return False
 
             Dim bVal As Boolean
             If iPeriods = 0 Then
@@ -98,7 +98,7 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
             End If
             Dim afPrices() As Single = oDP.ArrClose()
             ' Benchmark closes are read by the same bar index as afPrices, up to NumRec - 1.
-            Dim afSymPrices() As Single = moDataCache.GetData(oDP, Sym, oDP.Country, String.Empty, enuSymbolType.Stock, CCustomDataCache.enuField.eClose)
+            Dim afSymPrices() As Single = moDataCache.GetData(oDP, Sym, oDP.Country, String.Empty, enuSymbolType.enuSymbolTypeStock, CCustomDataCache.enuField.Close)
             ReDim afValues(oDP.NumRec - 1)
             ' The first Periods entries keep the 0 left by ReDim.
             For c As Integer = Periods To oDP.NumRec - 1
@@ -132,7 +132,7 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
             If moDataCache Is Nothing Then
                 moDataCache = New CCustomDataCache
             End If
-            Dim afSymPrices() As Single = moDataCache.GetData(oDP, Sym, oDP.Country, String.Empty, enuSymbolType.Stock, CCustomDataCache.enuField.eClose)
+            Dim afSymPrices() As Single = moDataCache.GetData(oDP, Sym, oDP.Country, String.Empty, enuSymbolType.enuSymbolTypeStock, CCustomDataCache.enuField.Close)
             ReDim afValues(oDP.NumRec - 1)
 
             ' Daily and longer bars blend 5, 10 and 20 bar lookbacks. Each uses a fixed divisor
@@ -231,19 +231,19 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
         End If
 
         Select Case ePeriodicity
-            Case enuPeriodicity.Year
+            Case enuPeriodicity.enuPeriodYearly
                 Return 10
-            Case enuPeriodicity.Quarter
+            Case enuPeriodicity.enuPeriodQuarterly
                 Return 10
-            Case enuPeriodicity.Month
+            Case enuPeriodicity.enuPeriodMonthly
                 Return 10
-            Case enuPeriodicity.Week
+            Case enuPeriodicity.enuPeriodWeekly
                 Return 10
-            Case enuPeriodicity.Day
+            Case enuPeriodicity.enuPeriodDaily
                 Return 10
-            Case enuPeriodicity.Tick
+            Case enuPeriodicity.enuPeriodTicks
                 Return 0.5
-            Case enuPeriodicity.Minute
+            Case enuPeriodicity.enuPeriodMinutes
                 '' its intraday
                 If nCompression < 5 Then
                     Return 0.5

@@ -11,11 +11,6 @@ Partial Public Class CIndicatorLib
     Inherits CIndicatorLibBase
 
 #Region "Variable Declaration"
-    ''' <summary>
-    ''' Lowest finite Single, used as the marker for a missing value. CleanData and GetCloseArrays
-    ''' test it by exact equality.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -3.402823466E+38!
 
 #End Region 'Variable Declaration
 
@@ -156,7 +151,7 @@ Partial Public Class CIndicatorLib
     ''' DayOfWeek, so dDate is expected to be a weekday.
     ''' </summary>
     Private Shared Function GetIndexInSegment(ByVal dAlignDate As Date, ByVal dDate As Date, ByVal nAlignPeriod As enuPeriodicity) As Integer
-        If nAlignPeriod <> enuPeriodicity.PERIOD_W Then
+        If nAlignPeriod <> enuPeriodicity.enuPeriodWeekly Then
             Throw New ApplicationException("GetIndexInSegment only supported for Weekly alignment")
         End If
 
@@ -330,42 +325,42 @@ Partial Public Class CIndicatorLib
 
 
             Select Case nMarketBreadth
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.NEW_HIGHS_50 : sSymbol = "50.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.NEW_HIGHS_150 : sSymbol = "150.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.NEW_HIGHS_200 : sSymbol = "200.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.HIGHS_2W : sSymbol = "2W.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.HIGHS_4W : sSymbol = "4W.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.ADVANCED_DECLINED : sSymbol = "AD.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.ADVANCED_RATIO : sSymbol = "AR.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.PRICE_BREADTH : sSymbol = "BP.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.MOMENTUM : sSymbol = "MO.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.MCCLELLAN_OSCILLATOR : sSymbol = "MI.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.PUT_CALL_EQUITY : sSymbol = "PCRE.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.PUT_CALL_INDEX : sSymbol = "PCRI.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.PUT_CALL_TOTAL : sSymbol = "PCRT.N"
-                Case CIndicatorLibBase.enuMarketBreadthIndicator.CBOE_VOLATILITY_INDEX
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove50MA : sSymbol = "50.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove150MA : sSymbol = "150.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove200MA : sSymbol = "200.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enu2W : sSymbol = "2W.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enu4W : sSymbol = "4W.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuAdvanceDecline : sSymbol = "AD.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuTRIN : sSymbol = "AR.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuBullishPercentIndex : sSymbol = "BP.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuMcClellanOscillator : sSymbol = "MO.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuMcClellanSummationIndex : sSymbol = "MI.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioEquities : sSymbol = "PCRE.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioIndexes : sSymbol = "PCRI.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioTotal : sSymbol = "PCRT.N"
+                Case CIndicatorLibBase.enuMarketBreadthIndicator.enuVIX
                     Select Case nExchange
-                        Case enuMarketBreadthExchange.VIX : sSymbol = "VIX.N"
-                        Case enuMarketBreadthExchange.VXO : sSymbol = "VXO.N"
-                        Case enuMarketBreadthExchange.VNX : sSymbol = "VXN.N"
-                        Case enuMarketBreadthExchange.VXD : sSymbol = "VXD.N"
+                        Case enuMarketBreadthExchange.enuGlobal : sSymbol = "VIX.N"
+                        Case enuMarketBreadthExchange.enuAMEX : sSymbol = "VXO.N"
+                        Case enuMarketBreadthExchange.enuNASDAQ : sSymbol = "VXN.N"
+                        Case enuMarketBreadthExchange.enuNYSE : sSymbol = "VXD.N"
                         Case Else : Return False 'invalid volatility index source
                     End Select
-                    nExchange = enuMarketBreadthExchange.CBOE_VOLATILITY
+                    nExchange = enuMarketBreadthExchange.enuGlobal
                 Case Else : Return False 'invalid market breadth indicator
             End Select
 
             Select Case nExchange
-                Case enuMarketBreadthExchange.US_INDEX : sIndexEx = "$" & sSymbol
-                Case enuMarketBreadthExchange.NYSE : sIndexEx = "$NY" & sSymbol
-                Case enuMarketBreadthExchange.NASDAQ : sIndexEx = "$NQ" & sSymbol
-                Case enuMarketBreadthExchange.AMEX : sIndexEx = "$AX" & sSymbol
+                Case enuMarketBreadthExchange.enuGlobal : sIndexEx = "$" & sSymbol
+                Case enuMarketBreadthExchange.enuNYSE : sIndexEx = "$NY" & sSymbol
+                Case enuMarketBreadthExchange.enuNASDAQ : sIndexEx = "$NQ" & sSymbol
+                Case enuMarketBreadthExchange.enuAMEX : sIndexEx = "$AX" & sSymbol
                 Case Else : sIndexEx = "$" & sSymbol
             End Select
 
             ' Uses the same periodicity and compression as oDP so the dates can be matched bar for
             ' bar.
-            oDPMarketBreadth = oDP.GetDPEx(sIndexEx, "US", "", enuSymbolType.INDEX, oDP.Periodicity, oDP.Compression)
+            oDPMarketBreadth = oDP.GetDPEx(sIndexEx, "US", "", enuSymbolType.enuSymbolTypeIndex, oDP.Periodicity, oDP.Compression)
 
             If oDPMarketBreadth Is Nothing OrElse oDPMarketBreadth.NumRec <= 0 Then Return False
 

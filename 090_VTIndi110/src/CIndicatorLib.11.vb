@@ -8,11 +8,6 @@ Imports ZenveLor.CIndicatorLibBase
 Partial Public Class CIndicatorLib
 	Inherits CIndicatorLibBase
 
-    ''' <summary>
-    ''' Lowest finite Single value, written by indRaiseToPower as a marker for bars it cannot
-    ''' compute.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -3.4028235E+38
 
     ''' <summary>
     ''' Writes |afData| for bars nStartBar to nEndBar. It returns False on a rejected range or a

@@ -654,7 +654,7 @@ NoError1:
 
             Dim fTPOSize As Single
 
-            If nUnit <> ZenveLor.enuMoneyZoneUnit.mzuPoints Then
+            If nUnit <> ZenveLor.enuMoneyZoneUnit.enuMoneyZoneUnitIncrements Then
                 ' The subroutine replaces a size that is not positive with 0.0000000001
                 fTPOSize = CalculateTPOSize(oDP, nStartRec, fTPOIncrement, nUnit)
                 If fTPOSize <= 0 Then
@@ -675,7 +675,7 @@ NoError1:
             ' Outside the capped branch, CInt rounds the level count to nearest with halves to
             ' even. Example: range 2.5 with size 1 gives 2, and range 0.4 with size 1 gives 0,
             ' which is raised to 1 below.
-            If nUnit <> ZenveLor.enuMoneyZoneUnit.mzuPoints Then
+            If nUnit <> ZenveLor.enuMoneyZoneUnit.enuMoneyZoneUnitIncrements Then
                 ' Decrease amount of units if the range is big
                 If fPricesRange / fTPOSize > 1000 Then
                     ' The cap keeps the scale at 1001 prices. The size is stretched to range /
@@ -765,7 +765,7 @@ NoError1:
         Dim sNativeMethod = String.Empty
         Try
             ' This is the same as indDetermineMoneyZoneRecordRange2 with mzbComplete boundaries.
-            indDetermineMoneyZoneRecordRange2(oDP, nLookback, nHistorical, nNumRec, enuMoneyZoneBoundaries.mzbComplete, nStartRec, nEndRec)
+            indDetermineMoneyZoneRecordRange2(oDP, nLookback, nHistorical, nNumRec, enuMoneyZoneBoundaries.enuDefault, nStartRec, nEndRec)
 
         Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeMethod)
             ' log the error
@@ -811,21 +811,21 @@ NoError1:
             Dim nMinEndRange As Integer = DetermineMoneyZoneEndRec(oDP.TradePeriodPC, _
                 adDates, nNumRec, True, nBoundary)
 
-            If nHistorical = enuMoneyZoneHistorical.mzhSinceEarly Then
+            If nHistorical = enuMoneyZoneHistorical.enuCurrent Then
                 ' Since-early starts just after that period's first record. If that record is also
                 ' the last one, nStartRec ends up past nEndRec, and the money zone functions then
                 ' return False.
                 nStartRec = nMinEndRange + 1
             Else
                 ' The lookback is counted in daily periods back from that period's first record.
-                nStartRec = DetermineMoneyZoneStartRec(oDP.TradePeriod(enuPeriodicity.Daily), _
+                nStartRec = DetermineMoneyZoneStartRec(oDP.TradePeriod(enuPeriodicity.enuPeriodDaily, 1), _
                       adDates, nMinEndRange, nLookback)
             End If
 
             ' nEndRec is the last period's first record only for mzhSinceStart. For any other
             ' setting it is nNumRec - 1, the last record.
             nEndRec = DetermineMoneyZoneEndRec(oDP.TradePeriodPC, adDates, nNumRec, _
-                                 nHistorical = enuMoneyZoneHistorical.mzhSinceStart, nBoundary)
+                                 nHistorical = enuMoneyZoneHistorical.enuHistorical, nBoundary)
 
         Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeMethod)
             ' log the error
@@ -852,8 +852,8 @@ NoError1:
             Dim dtEndRange As Date = adDates(nNumRec - 1)
             ' mzbComplete truncates the last date to its day for intraday data, and to the first
             ' of its month otherwise. The search then lands on the first record of that period.
-            If nBoundary = enuMoneyZoneBoundaries.mzbComplete Then
-                If oTP.Periodicity = ZenveLor.enuPeriodicity.Intraday Then
+            If nBoundary = enuMoneyZoneBoundaries.enuDefault Then
+                If oTP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                     dtEndRange = dtEndRange.Date
                 Else
                     ' Not intraday: end at beginning of month
@@ -861,9 +861,8 @@ NoError1:
                 End If
             Else
                 Select Case nBoundary
-                    ' mzbPartial keeps the last record's own date.
-                    Case ZenveLor.enuMoneyZoneBoundaries.mzbPartial
-                    Case ZenveLor.enuMoneyZoneBoundaries.mzbWeekly, ZenveLor.enuMoneyZoneBoundaries.mzbMonthly
+                    ' Any other boundary keeps the last record's own date.
+                    Case ZenveLor.enuMoneyZoneBoundaries.enuWeekly, ZenveLor.enuMoneyZoneBoundaries.enuMonthly
                         dtEndRange = New Date(dtEndRange.Year, dtEndRange.Month, 1)
                 End Select
             End If
@@ -927,13 +926,13 @@ NoError1:
         ' size. Points, and any other value, leave the size at 0, which is replaced below.
         Select Case nUnit
 
-            Case ZenveLor.enuMoneyZoneUnit.mzuDollars
+            Case ZenveLor.enuMoneyZoneUnit.enuMoneyZoneUnitPointsPerIncrement
                 fTPOSize = fTPOIncrement
 
-            Case ZenveLor.enuMoneyZoneUnit.mzuCents
+            Case ZenveLor.enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement
                 fTPOSize = CSng(fTPOIncrement * oDP.TickSize)
 
-            Case ZenveLor.enuMoneyZoneUnit.mzuPoints
+            Case ZenveLor.enuMoneyZoneUnit.enuMoneyZoneUnitIncrements
             End Select
 
         ' Exception for TPO

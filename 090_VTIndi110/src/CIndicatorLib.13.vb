@@ -686,17 +686,17 @@ Partial Public Class CIndicatorLib
                 ' kept.
                 Select Case nTimeframe
                     Case 4 '5-minutes
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.MinuteBar, 5)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 5)
                     Case 5 '15-minutes
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.MinuteBar, 15)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 15)
                     Case 6 '30-minutes
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.MinuteBar, 30)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 30)
                     Case 7 '60-minutes
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.MinuteBar, 60)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 60)
                     Case 8 ' Fourhours
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.FourHourly, 1)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 240)
                     Case 9 ' Hourly
-                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.Hourly, 1)
+                        SingletonPeriod = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 60)
                 End Select
 
             End If
@@ -706,7 +706,7 @@ Partial Public Class CIndicatorLib
             End If
         End If
 
-        GetDTSymbolAndTimeframe = oDP.GetDPEx(sSymbol, , , , per, par)
+        GetDTSymbolAndTimeframe = oDP.GetDPEx(sSymbol, "", "", enuSymbolType.enuSymbolTypeInvalid, per, par)
 
     End Function
 #End Region

@@ -536,16 +536,14 @@ Partial Public Class CIndicatorLib
         ' Any other value, including one outside the enum, throws ApplicationException carrying
         ' its numeric value.
         Select Case nPeriod
-            Case ZenveLor.enuSeasonalityFloatingPeriod.Weekly
-                Return ZenveLor.enuPeriodicity.Weekly
-            Case ZenveLor.enuSeasonalityFloatingPeriod.Monthly
-                Return ZenveLor.enuPeriodicity.Monthly
-            Case ZenveLor.enuSeasonalityFloatingPeriod.Quarterly
-                Return ZenveLor.enuPeriodicity.Quarterly
-            Case ZenveLor.enuSeasonalityFloatingPeriod.Semiannual
-                Return ZenveLor.enuPeriodicity.Semiannual
-            Case ZenveLor.enuSeasonalityFloatingPeriod.Annual
-                Return ZenveLor.enuPeriodicity.Annual
+            Case ZenveLor.enuSeasonalityFloatingPeriod.enuWeekly
+                Return ZenveLor.enuPeriodicity.enuPeriodWeekly
+            Case ZenveLor.enuSeasonalityFloatingPeriod.enuMonthly
+                Return ZenveLor.enuPeriodicity.enuPeriodMonthly
+            Case ZenveLor.enuSeasonalityFloatingPeriod.enuQuarterly
+                Return ZenveLor.enuPeriodicity.enuPeriodQuarterly
+            Case ZenveLor.enuSeasonalityFloatingPeriod.enuYearly
+                Return ZenveLor.enuPeriodicity.enuPeriodYearly
 
             Case Else
                 Throw New ApplicationException("Invalid seasonality period: " & CInt(nPeriod))

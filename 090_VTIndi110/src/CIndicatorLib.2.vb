@@ -10,11 +10,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class CIndicatorLib
     Inherits ZenveLor.CIndicatorLibBase
 
-    ''' <summary>
-    ''' This is the sentinel for "no value". Outputs before a series is defined are set to it, and
-    ''' indMovingSum treats inputs equal to it as missing.
-    ''' </summary>
-    Private Const FLT_FLOOR As Single = -3.4028235E+38F '-Single.MaxValue
 
 
     Public Overrides Function indCommoditySelectionIndex(nStartRec As Integer, nNumRec As Integer, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, dMargin As Double, dPriceFactor As Double, nPeriods As Integer, fCommission As Single, ByRef afCommSelIndex() As Single) As Boolean

@@ -5,11 +5,6 @@ Partial Public Class CIndicatorLib
 
 #Region "Statistic Functions"
 #Region "indStdDevSample "
-    ''' <summary>
-    ''' Most negative finite Single; marks records that have too few earlier records for a value.
-    ''' indCorrelationNormalized compares against it exactly.
-    ''' </summary>
-    Const FLT_FLOOR As Single = -3.4028235E+38 'flt.max * -1
 
     ''' <summary>
     ''' Sample standard deviation over trailing windows of nPeriods records, written from nStartRec

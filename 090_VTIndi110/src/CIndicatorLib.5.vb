@@ -10,7 +10,6 @@ Partial Public Class CIndicatorLib
 #Region "Local Constants and Data Structures"
 
     '   Constants
-    Private Const FLT_FLOOR As Single = -3.402823466E+38  'Smallest float
 
 #End Region 'Local Constants and Data Structures
 

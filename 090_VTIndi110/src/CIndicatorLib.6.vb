@@ -9,11 +9,6 @@ Imports ZenveLor.enuPriceUnit
 Partial Public Class CIndicatorLib
    Inherits ZenveLor.CIndicatorLibBase
 
-    ''' <summary>
-    ''' Equal to -Single.MaxValue. Used as the "no value" marker for bars that have no valid result,
-    ''' such as lead-in bars and non-positive Keltner bands.
-    ''' </summary>
-    Const FLT_FLOOR As Single = -(3.4028235E+38)
   
     ''=========================================================================================================
     ''=========================================================================================================
@@ -46,7 +41,7 @@ Partial Public Class CIndicatorLib
             If nNumRec <= 0 Then Exit Function
             If nStartRec < 0 Then Exit Function
             If fValue < 0 Then Exit Function
-            If enuUnits < EnuPriceUnit_eVTATRUnits Or enuUnits > EnuPriceUnit_eVTCurrencyUnits Then Exit Function
+            If enuUnits < enuPriceUnitATR Or enuUnits > enuPriceUnitPoints Then Exit Function
             If nPeriod < 1 Or nATRPeriod < 1 Then Exit Function
 
             ' Preserve keeps the caller's existing entries. Only bars from lBeginCount + nPeriod
@@ -63,7 +58,7 @@ Partial Public Class CIndicatorLib
             End If
 
             Select Case enuUnits
-                Case EnuPriceUnit_eVTATRUnits
+                Case enuPriceUnitATR
                     ' The threshold scales with ATR. If ATR cannot be computed, the whole call
                     ' returns False.
                     bRetCode = indWildersVolatility(nStartRec, nNumRec, afHigh, afLow, afClose, nATRPeriod, afATR)
@@ -90,7 +85,7 @@ Partial Public Class CIndicatorLib
                     Else
                         Return False
                     End If
-                Case EnuPriceUnit_eVTPercentUnits
+                Case enuPriceUnitPercent
                     ' fValue is a percent of the prior high or low. Example: fValue 2 gives 0.02,
                     ' so with a prior high of 50 the open must exceed 51.
                     fDefaultSetting = fValue / 100
@@ -100,7 +95,7 @@ Partial Public Class CIndicatorLib
                                           ((bCountGapDown) AndAlso _
                                            (afLow(I - 1) - afOpen(I) > afLow(I - 1) * fDefaultSetting) And (afClose(I) < afLow(I - 1))))
                     Next
-                Case EnuPriceUnit_eVTCurrencyUnits
+                Case enuPriceUnitPoints
                     fDefaultSetting = fValue
                     For I = lBeginCount To nStartRec + nNumRec - 1
                         abGapUpDown(I) = (((bCountGapUp) AndAlso (afOpen(I) > afHigh(I - 1) + fDefaultSetting) And _

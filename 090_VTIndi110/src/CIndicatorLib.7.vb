@@ -32,7 +32,6 @@ Partial Public Class CIndicatorLib
     '
     '===============================================================================
 
-    Const FLT_FLOOR As Single = Single.MinValue 'value used in declarations using "one time, never needed" flagged value
 
     '====================
     '=== Median Price ===

@@ -16,7 +16,6 @@ Partial Public Class CIndicatorLib
     '     -3.4028235E+38 only replaces the extremelysmall value, not propagate it
     ' to neighbours.
     '*******************************************************************************
-    Private Const FLT_FLOOR As Single = -3.4028235E+38
 
     '*************************************************************************
     'ABSTRACT             : This procedure calculates Klinger volume oscillator as the difference between two,
@@ -278,7 +277,7 @@ Partial Public Class CIndicatorLib
                 Exit Function
             End If
 
-            If oDP.Periodicity <> enuPeriodicity.Daily OrElse oDP.Compression <> 1 Then
+            If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily OrElse oDP.Compression <> 1 Then
                 Exit Function
             End If
 
@@ -545,7 +544,7 @@ Partial Public Class CIndicatorLib
             End If
 
             ' oTP is set only for intraday alignment; otherwise Nothing is passed on.
-            If nAlignPeriod = enuPeriodicity.Intraday Then
+            If nAlignPeriod = enuPeriodicity.enuPeriodMinutes Then
                 oTP = oDP.TradePeriod(nAlignPeriod, nAlignCompression)
             End If
 

@@ -92,7 +92,7 @@ Block_Exit:
 				nPeriods = CInt(mafParamValue(1))
 			End If
 		Else
-			nExchanges = CIndicatorLibBase.enuMarketBreadthExchange.NYSEOnly
+			nExchanges = CIndicatorLibBase.enuMarketBreadthExchange.enuNYSE
 			If Me.mbSmoothIt = True Then
 				nPeriods = CInt(mafParamValue(0))
 			End If
@@ -175,7 +175,7 @@ Public Class CMarketBreadthARMS : Inherits CMarketBreadthBase
 			 1 _
 			}, New String() { _
 			 "1" _
-			}, afMinIndicator, afMaxIndicator, True, oPlot.Palette(enuPCDPalette.PCDPALETTE_MINIMUM_DISTINCT))
+			}, afMinIndicator, afMaxIndicator, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sBuf)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sBuf, False)
 		End Try
@@ -196,7 +196,7 @@ Public Class CMarketBreadth50 : Inherits CMarketBreadthBase
 			 0, 50, 100 _
 			}, New String() { _
 			 "0", "50", "100" _
-			}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.PCDPALETTE_MINIMUM_DISTINCT))
+			}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sBuf)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sBuf, False)
 		End Try
@@ -239,7 +239,7 @@ Public Class CMarketBreadthBPI : Inherits CMarketBreadthBase
 			 0, 30, 50, 70, 100 _
 			}, New String() { _
 			 "0", "30", "50", "70", "100" _
-			}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.PCDPALETTE_MINIMUM_DISTINCT))
+			}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sBuf)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sBuf, False)
 		End Try

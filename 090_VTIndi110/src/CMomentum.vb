@@ -37,7 +37,7 @@ Public NotInheritable Class CMomentum
                     afCustomAmt(0) = 100
                     asCustomLabel(0) = "100"
 
-                    oPlot.PlotFullScaleCustom(1, afCustomAmt, asCustomLabel, afIndicator, afIndicator, True, oPlot.Palette(enuPCDPalette.cdpBright))
+                    oPlot.PlotFullScaleCustom(1, afCustomAmt, asCustomLabel, afIndicator, afIndicator, True, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 End If
 

@@ -43,7 +43,7 @@ Public NotInheritable Class CMoneyFlowIndex
                     asCustomLabel(1) = "20"
                     asCustomLabel(0) = "0"
 
-                    oPlot.PlotFullScaleCustom(4, afCustomAmt, asCustomLabel, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.cdpBright))
+                    oPlot.PlotFullScaleCustom(4, afCustomAmt, asCustomLabel, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 End If
 

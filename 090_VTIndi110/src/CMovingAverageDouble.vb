@@ -1,6 +1,6 @@
 Imports ZenveLor
 
-Public NotInheritable Class CMovingAverageDouble
+Public MustInherit Class CMovingAverageDouble
     Inherits CIndicatorBase
     ''' <summary>
     ''' Parameter slots: the price field, then the fast and slow period counts.

@@ -1,6 +1,6 @@
 Imports ZenveLor
 
-Public NotInheritable Class CMovingAverageFixed
+Public MustInherit Class CMovingAverageFixed
     Inherits CIndicatorBase
     ''' <summary>
     ''' Slot 0 picks the price field. Slots 1 to 3 hold fast periods A to C, and slots 4 to 6 hold

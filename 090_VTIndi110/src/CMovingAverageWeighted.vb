@@ -1,6 +1,6 @@
 Imports ZenveLor
 
-Public NotInheritable Class CMovingAverageWeighted
+Public MustInherit Class CMovingAverageWeighted
     Inherits CIndicatorBase
 
     ''' <summary>

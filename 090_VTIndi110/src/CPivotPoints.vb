@@ -130,8 +130,8 @@ Public NotInheritable Class CPivotPoints
         Dim anValleys() As Integer    ' ** Valley (bar numbers) array from calculation
         Dim oCalc As CCalculationsBase
         'Get the calculation values.
-        oCalc = oDP.GetDPCalculation(enuDPCalculationType.GetPivotPoints, _
-                enuTerm.Term1, New Single() {ParameterValue(0)})
+        oCalc = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, _
+                enuTerm.enuTermShort, New Single() {ParameterValue(0)})
         'Get the peaks and valleys data from the calculation
         anPeaks = oCalc.ArrayIntegerData(0)
         nNumPeaks = oCalc.ArrayNumRec(0)

@@ -120,8 +120,8 @@ Partial Public NotInheritable Class CPointAndFigure
         Try
             'Now go get pnf results...
             afParameters = New Single() {ParameterValue(0), ParameterValue(1), ParameterValue(2), -1}
-            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.PointAndFigure, _
-                                    enuTerm.Term1, afParameters)
+            Dim oCalc As CCalculationsBase = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, _
+                                    enuTerm.enuTermShort, afParameters)
             oCalc.PointAndFigureData(tPNFColumns, nNumColumns, tAllBoxes, nNumBoxes, anLowHigh)
             'Exit Sub if problem (should be trapped in PNF)
             If nNumColumns = Nothing And nNumBoxes = Nothing Then Exit Sub
@@ -289,7 +289,7 @@ Partial Public NotInheritable Class CPointAndFigure
         End If
         ' The label count matches the length of afPrice and sTicks.
         oPlot.PlotFullScaleCustom(CShort(nMaxBoxScaleNdx + 1), _
-                        afPrice, sTicks, afMin, afMax, False, oPlot.Palette(enuPCDPalette.PCD_Grid))
+                        afPrice, sTicks, afMin, afMax, False, oPlot.Palette(enuPCDPalette.enuPalGridlines))
 
     End Sub
     Private Shared Function Min(ByVal f1 As Single, ByVal f2 As Single, ByVal f3 As Single) As Single

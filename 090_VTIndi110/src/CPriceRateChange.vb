@@ -45,7 +45,7 @@ Public NotInheritable Class CPriceRateChange
           asCustomYText(0) = "-10"
           ' The scale uses the fixed levels instead of an auto range, so -10, 0 and +10 stay in
           ' place whatever the data.
-          oPlot.PlotFullScaleCustom(3, afCustomY, asCustomYText, afTmp, afTmp, False, oPlot.Palette(enuPCDPalette.ENUM_PCD_PALLETE_GREENGREYRED))
+          oPlot.PlotFullScaleCustom(3, afCustomY, asCustomYText, afTmp, afTmp, False, oPlot.Palette(enuPCDPalette.enuPalScale))
         End If
       End With
 

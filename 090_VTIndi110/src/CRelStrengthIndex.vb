@@ -38,7 +38,7 @@ Public NotInheritable Class CRelStrengthIndex
                 ' The count 3 passed below must match the length of these mark and label arrays.
                 Dim afDefaultMarks() As Single = {70.0#, 50.0#, 30.0#}
                 Dim astrDefaultLabels() As String = {"70", "50", "30"}
-                oPlot.PlotFullScaleCustom(3, afDefaultMarks, astrDefaultLabels, afZeros, afCeiling, False, oPlot.Palette(enuPCDPalette.nuPCDPAL_SECPANELDEFAULT))
+                oPlot.PlotFullScaleCustom(3, afDefaultMarks, astrDefaultLabels, afZeros, afCeiling, False, oPlot.Palette(enuPCDPalette.enuPalScale))
             End If
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sTrace)

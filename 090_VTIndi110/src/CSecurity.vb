@@ -993,31 +993,31 @@ Public Class CSecurity
     ''' </summary>
     Friend Function AuthorizedARM2(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
-            Case enuSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.LEAPS
+            Case enuSymbolType.enuSymbolTypeOption
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.Index
+            Case enuSymbolType.enuSymbolTypeIndex
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.Fund
+            Case enuSymbolType.enuSymbolTypeFund
                 Return goSecurity.AuthorizedARM2Funds
-            Case enuSymbolType.Future
+            Case enuSymbolType.enuSymbolTypeFuture
                 Return goSecurity.AuthorizedARM2Futures
-            Case enuSymbolType.Combination
+            Case enuSymbolType.enuSymbolTypeFutureSpread
                 Return goSecurity.AuthorizedARM2Futures
-            Case enuSymbolType.FutureSpot
+            Case enuSymbolType.enuSymbolTypeCommodity
                 Return goSecurity.AuthorizedARM2Futures
-            Case enuSymbolType.Foreign
+            Case enuSymbolType.enuSymbolTypeForex
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.Yield
+            Case enuSymbolType.enuSymbolTypeComposite
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.StockFund
+            Case enuSymbolType.enuSymbolTypeGroup
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.Unknown
+            Case enuSymbolType.enuSymbolTypeInvalid
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.Deriviative
+            Case enuSymbolType.enuSymbolTypeOptionableEquity
                 Return goSecurity.AuthorizedARM2Stocks
-            Case enuSymbolType.IndexFuturesComponent
+            Case enuSymbolType.enuSymbolTypeStockSpread
                 Return goSecurity.AuthorizedARM2Stocks
         End Select
     End Function
@@ -1027,31 +1027,31 @@ Public Class CSecurity
     ''' </summary>
     Friend Function AuthorizedARM3(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
-            Case enuSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.LEAPS
+            Case enuSymbolType.enuSymbolTypeOption
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.Index
+            Case enuSymbolType.enuSymbolTypeIndex
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.Fund
+            Case enuSymbolType.enuSymbolTypeFund
                 Return goSecurity.AuthorizedARM3Funds
-            Case enuSymbolType.Future
+            Case enuSymbolType.enuSymbolTypeFuture
                 Return goSecurity.AuthorizedARM3Futures
-            Case enuSymbolType.Combination
+            Case enuSymbolType.enuSymbolTypeFutureSpread
                 Return goSecurity.AuthorizedARM3Futures
-            Case enuSymbolType.FutureSpot
+            Case enuSymbolType.enuSymbolTypeCommodity
                 Return goSecurity.AuthorizedARM3Futures
-            Case enuSymbolType.Foreign
+            Case enuSymbolType.enuSymbolTypeForex
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.Yield
+            Case enuSymbolType.enuSymbolTypeComposite
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.StockFund
+            Case enuSymbolType.enuSymbolTypeGroup
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.Unknown
+            Case enuSymbolType.enuSymbolTypeInvalid
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.Deriviative
+            Case enuSymbolType.enuSymbolTypeOptionableEquity
                 Return goSecurity.AuthorizedARM3Stocks
-            Case enuSymbolType.IndexFuturesComponent
+            Case enuSymbolType.enuSymbolTypeStockSpread
                 Return goSecurity.AuthorizedARM3Stocks
         End Select
     End Function
@@ -1061,31 +1061,31 @@ Public Class CSecurity
     ''' </summary>
     Friend Function AuthorizedARM4(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
-            Case enuSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.LEAPS
+            Case enuSymbolType.enuSymbolTypeOption
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.Index
+            Case enuSymbolType.enuSymbolTypeIndex
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.Fund
+            Case enuSymbolType.enuSymbolTypeFund
                 Return goSecurity.AuthorizedARM4Funds
-            Case enuSymbolType.Future
+            Case enuSymbolType.enuSymbolTypeFuture
                 Return goSecurity.AuthorizedARM4Futures
-            Case enuSymbolType.Combination
+            Case enuSymbolType.enuSymbolTypeFutureSpread
                 Return goSecurity.AuthorizedARM4Futures
-            Case enuSymbolType.FutureSpot
+            Case enuSymbolType.enuSymbolTypeCommodity
                 Return goSecurity.AuthorizedARM4Futures
-            Case enuSymbolType.Foreign
+            Case enuSymbolType.enuSymbolTypeForex
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.Yield
+            Case enuSymbolType.enuSymbolTypeComposite
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.StockFund
+            Case enuSymbolType.enuSymbolTypeGroup
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.Unknown
+            Case enuSymbolType.enuSymbolTypeInvalid
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.Deriviative
+            Case enuSymbolType.enuSymbolTypeOptionableEquity
                 Return goSecurity.AuthorizedARM4Stocks
-            Case enuSymbolType.IndexFuturesComponent
+            Case enuSymbolType.enuSymbolTypeStockSpread
                 Return goSecurity.AuthorizedARM4Stocks
         End Select
     End Function
@@ -1095,19 +1095,19 @@ Public Class CSecurity
     ''' Both conditions apply together, so a Futures profile on a realtime feed needs both licences.
     ''' </summary>
     Friend Function AuthorizedProfile(ByVal nProfileType As enuProfileType, ByVal nProfileMode As enuProfileMode) As Boolean
-        If nProfileType = enuProfileType.Futures Then
+        If nProfileType = enuProfileType.enuFutures Then
             If Me.AuthorizedFutures = False Then
                 Return False
             End If
         End If
         Select Case nProfileMode
             ' None adds no condition and falls through to True, as does any mode not listed.
-            Case enuProfileMode.None
-            Case enuProfileMode.RealtimeDatafeed
+            Case enuProfileMode.enuEOD
+            Case enuProfileMode.enuRT
                 If Me.AuthorizedRT = False Then
                     Return False
                 End If
-            Case enuProfileMode.Tradestation
+            Case enuProfileMode.enuRT
                 If Me.AuthorizedRT = False Then
                     Return False
                 End If

@@ -45,7 +45,7 @@ Public NotInheritable Class CStochastics
 					asChannel(2) = "80"
 					asChannel(1) = "20"
 					asChannel(0) = "0"
-					oPlot.PlotFullScaleCustom(4, afChannel, asChannel, afMin, afMax, False, oPlot.Palette(enuPCDPalette.Secondary))
+					oPlot.PlotFullScaleCustom(4, afChannel, asChannel, afMin, afMax, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 				End If
 			End With
 		Catch exc As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sSource) = True

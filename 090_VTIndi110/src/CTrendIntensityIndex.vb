@@ -49,7 +49,7 @@ Public NotInheritable Class CTrendIntensityIndex
                     ' The first argument is the guide-line count and must equal the length of
                     ' alineSeries and asLineLabel. The same 0 and 100 series keep the scale
                     ' aligned with the indicator plot.
-                    oPlot.PlotFullScaleCustom(2, alineSeries, asLineLabel, afSeries2, afTopLine, False, oPlot.Palette(enuPCDPalette.pcdPaletteBlueOrange))
+                    oPlot.PlotFullScaleCustom(2, alineSeries, asLineLabel, afSeries2, afTopLine, False, oPlot.Palette(enuPCDPalette.enuPalScale))
                 End If
             End With
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)

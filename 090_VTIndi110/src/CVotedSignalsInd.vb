@@ -40,7 +40,7 @@ Public NotInheritable Class CVotedSignalsInd
             ' if we aren't analyzing the signals, skip this indicator
             If oSignals Is Nothing Then Exit Sub
             ' Signal markers are not drawn in SignalDirExecute mode.
-            If goGlobals.Mode = enuMode.SignalDirExecute Then Exit Sub
+            If goGlobals.Mode = enuMode.SIGNALS_MODE Then Exit Sub
             ' A new CSignals is built on each call and discarded after plotting.
             Dim goPlotSignals As New CSignals()
 
@@ -103,14 +103,14 @@ Public NotInheritable Class CVotedSignalsInd
                 Select Case enuSignal
                     ' Buy markers sit at the low and sell markers at the high, both in the price
                     ' zone. Any other enuSignals value adds no marker.
-                    Case enuSignals.BuySignal
-                        Call oPlotSignals.AddSignalToPlot(enuSignals.BuySignal, _
+                    Case enuSignals.enuSignalsLong
+                        Call oPlotSignals.AddSignalToPlot(enuSignals.enuSignalsLong, _
                                 alData(lSignalNum), afLow(lSignalNum), _
-                                enuPCDChartZone.czPrice)
-                    Case enuSignals.SellSignal
-                        Call oPlotSignals.AddSignalToPlot(enuSignals.SellSignal, _
+                                enuPCDChartZone.enuChartZonePricePlot)
+                    Case enuSignals.enuSignalsShort
+                        Call oPlotSignals.AddSignalToPlot(enuSignals.enuSignalsShort, _
                                 alData(lSignalNum), afHigh(lSignalNum), _
-                                enuPCDChartZone.czPrice)
+                                enuPCDChartZone.enuChartZonePricePlot)
                 End Select
             Next
             '------------------------------------------------------------

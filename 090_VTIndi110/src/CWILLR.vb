@@ -34,7 +34,7 @@ Public NotInheritable Class CWILLR
                     asRefLines(1) = "-80"
                     asRefLines(0) = "-20"
                     ' The count of 2 must match the length of afRefLines and asRefLines.
-                    oPlot.PlotFullScaleCustom(2, afRefLines, asRefLines, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.IndicatorLine2))
+                    oPlot.PlotFullScaleCustom(2, afRefLines, asRefLines, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
                 End If
             End With
 

@@ -8,7 +8,6 @@ Imports System.Drawing
 ''' to these values, so changing either breaks them.
 ''' </summary>
 <ComClass("D02CA785-496E-4B39-AF6C-C0C35482CE3C", "E47AF934-9E2A-4182-BD65-FBDB9C032DF8")>
-<GuidAttribute("D02CA785-496E-4B39-AF6C-C0C35482CE3C")>
 Public Class CNSIndicatorMain
 
     Public Sub InitError(ByVal sPath As String, ByVal sLogFileName As String)

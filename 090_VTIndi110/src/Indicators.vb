@@ -282,7 +282,7 @@ Public Class CMarketBreadth150
     Try
       ' Draws a scale from 0-100
       '
-      oPlot.PlotFullScaleCustom(3, New Single() {0, 50, 100}, New String() {"0", "50", "100"}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.pcdpScale))
+      oPlot.PlotFullScaleCustom(3, New Single() {0, 50, 100}, New String() {"0", "50", "100"}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
       Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
     End Try
@@ -315,7 +315,7 @@ Public Class CMarketBreadth200
     Try
       ' Draws a scale from 0-100
       '
-      oPlot.PlotFullScaleCustom(3, New Single() {0, 50, 100}, New String() {"0", "50", "100"}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.pcdpScale))
+      oPlot.PlotFullScaleCustom(3, New Single() {0, 50, 100}, New String() {"0", "50", "100"}, afMinIndicator, afMaxIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
       Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
     End Try

@@ -137,7 +137,7 @@ Public NotInheritable Class CCommoditySelectionIndex
                                    ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, _
                                    ByVal bShouldPlot As Boolean) As Boolean
         ' Make sure the symbol type is a Future, Forex or Index
-        Dim bValid As Boolean = (oDP.SymbolType = enuSymbolType.Future) Or (oDP.SymbolType = enuSymbolType.Forex) Or (oDP.SymbolType = enuSymbolType.Index)
+        Dim bValid As Boolean = (oDP.SymbolType = enuSymbolType.enuSymbolTypeFuture) Or (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Or (oDP.SymbolType = enuSymbolType.enuSymbolTypeIndex)
         ' Only Future, Forex and Index symbols are accepted; anything else returns False and draws
         ' nothing. The parameter checks below repeat ValidParameters because GetEntryFilterData
         ' reaches this method directly. Periods equal to the bar count pass, and more than that
@@ -730,7 +730,7 @@ Public NotInheritable Class CCOTIndex
 
         Dim oCalc As CCalculationsBase
 
-        oCalc = oDP.GetDPCalculation(enuDPCalculationType.CommitmentOfTraders, enuTerm.Long, New Single() {0.0F})
+        oCalc = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeCOTNetLongData, enuTerm.enuTermLong, New Single() {0.0F})
 
         ' A Nothing result means no COT calculation is available, and the index reports failure.
         If oCalc Is Nothing Then Return False

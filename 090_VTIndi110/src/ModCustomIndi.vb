@@ -135,7 +135,7 @@ Public NotInheritable Class CVolatilityBreakout
                     asScaleText(2) = CStr(0)
                     asScaleText(3) = CStr(-0.5)
 
-                    oPlot.PlotFullScaleCustom(5, afScaleValues, asScaleText, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.enuOverBought))
+                    oPlot.PlotFullScaleCustom(5, afScaleValues, asScaleText, afIndicator, afIndicator, False, oPlot.Palette(enuPCDPalette.enuPalScale))
 
                 End If
             End With
@@ -281,7 +281,7 @@ Public NotInheritable Class CUltimateOscillator
                     ' One reference line is drawn at 50, and its label matches its value.
                     asScaleText(0) = "50"
                     afScaleValues(0) = 50
-                    oPlot.PlotFullScaleCustom(1, afScaleValues, asScaleText, afIndicator, afIndicator, True, oPlot.Palette(enuPCDPalette.enuOverBought))
+                    oPlot.PlotFullScaleCustom(1, afScaleValues, asScaleText, afIndicator, afIndicator, True, oPlot.Palette(enuPCDPalette.enuPalScale))
                 End If
             End With
 

@@ -35,7 +35,7 @@ Public Class CSWLevelData
            Try
 
                Dim sSQL As String
-               Dim oReader As System.Data.OleDb.OleDbDataReader
+               Dim oReader As OleDb.OleDbDataReader
                Dim oData As CSWLevelData = Nothing
 
                ' Double quotes in the symbol are doubled so that a symbol containing a quote
@@ -79,7 +79,7 @@ Public Class CSWLevelData
            Try
 
                Dim nArrSize As Integer
-               Dim oReader As System.Data.OleDb.OleDbDataReader
+               Dim oReader As OleDb.OleDbDataReader
                Dim sSQL As String
 
                ' Each symbol has its own table named after the symbol. Rows are ordered by Date,

@@ -414,7 +414,7 @@ Public Overrides Function indRelativeStrength(ByVal nStartRec As Integer, ByVal 
         ReDim Preserve scaleFactor(nStartRec + nNumRec - 1)
         ReDim afRelativeStrength(nStartRec + nNumRec - 1)
 
-        If nUnitType = enuUnitType.eVT_PERCENT Then
+        If nUnitType = enuUnitType.enuUnitPrice Then
             ' This loop starts at index 0 whatever nStartRec is, so both input arrays must hold
             ' nStartRec + nNumRec elements.
             For nCtr = 0 To nStartRec + nNumRec - 1

@@ -843,7 +843,7 @@ Public Class CMultiLines
         Dim sMsg As String = String.Empty
         Dim j As Integer
         Try
-            PlotMultiLine(enuPCDChartZone.CHART_PRICEZONE, anLineColor, anLineStyle, anLineWidth, _
+            PlotMultiLine(enuPCDChartZone.enuChartZonePricePlot, anLineColor, anLineStyle, anLineWidth, _
                           oPlot, Nothing, Nothing)
 
             ' Strings
@@ -867,7 +867,7 @@ Public Class CMultiLines
         Dim nFont As Integer
 
         Try
-            PlotMultiLine(enuPCDChartZone.CHART_PRICEZONE, anLineColor, anLineStyle, anLineWidth, _
+            PlotMultiLine(enuPCDChartZone.enuChartZonePricePlot, anLineColor, anLineStyle, anLineWidth, _
                           oPlot, Nothing, Nothing)
 
             ' Strings - MultiText!
@@ -893,7 +893,7 @@ Public Class CMultiLines
         Try
             ' This overload draws lines only; labels are drawn by the overload that takes font
             ' arrays.
-            PlotMultiLine(enuPCDChartZone.CHART_FULLZONE, anLineColor, anLineStyle, anLineWidth, _
+            PlotMultiLine(enuPCDChartZone.enuChartZoneSystemPlot, anLineColor, anLineStyle, anLineWidth, _
                           oPlot, afMin, afMax)
         Catch oExcep As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
             modOTError.LogError(oExcep, Err.Number, Err.Description, oExcep.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, False)
@@ -912,7 +912,7 @@ Public Class CMultiLines
         Dim nFont As Integer
 
         Try
-            PlotMultiLine(enuPCDChartZone.CHART_FULLZONE, anLineColor, anLineStyle, anLineWidth, _
+            PlotMultiLine(enuPCDChartZone.enuChartZoneSystemPlot, anLineColor, anLineStyle, anLineWidth, _
                           oPlot, afMin, afMax)
 
             ' Strings - MultiText!
@@ -991,10 +991,10 @@ Public Class CMultiLines
         Try
             ' Plot the line
             Select Case enuChartZone
-                Case enuPCDChartZone.CHART_PRICEZONE
+                Case enuPCDChartZone.enuChartZonePricePlot
                     oPlot.PlotPriceMultiPolyLine(afX, afY, manBox, manNumPoints, manStyleIndex, mnNumLines, _
                            anLineColor, anLineStyle, anLineWidth)
-                Case enuPCDChartZone.CHART_FULLZONE
+                Case enuPCDChartZone.enuChartZoneSystemPlot
                     oPlot.PlotFullMultiPolyLine(afX, afY, manBox, manNumPoints, manStyleIndex, mnNumLines, _
                            anLineColor, anLineStyle, anLineWidth, afMin, afMax)
                 Case Else ' Do nothing

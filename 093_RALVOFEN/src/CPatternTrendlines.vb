@@ -11,6 +11,17 @@ Public Class CPatternTrendlines
     'This is the entry point for pattern indicators
     Inherits CPatternBase
 
+    Public Sub New()
+        InitializeDescription("Trendlines", "TDL", "Least-squares trend lines through price pivots: breaks, reversals, lines still forming and lines expired without a break.")
+        InitializeDisplaySettings(6, New String() {"Bearish Line", "Bullish Line", "Bearish Extension", "Bullish Extension", "Forming Line", "ATR Band"})
+        InitializeParameters(15, New String() {"Pivot Terms", "Find Reversals", "Minimum Points", "Minimum Length", "Maximum Length", "Minimum Distance Between Points", "Maximum Distance Between Points", "Minimum Angle", "Maximum Angle", "Method", "Draw ATR Band", "ATR Multiplier", "Distance Limit", "Line Fit R2", "Patterns"}, _
+                             New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum}, _
+                             New Single() {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreakOrBounce, 3, 10, 250, 2, 100, 0, 100000, enuMethod.enuMethodSearchForLines, 0, 1, 1, 0.9, enuPatterns.enuPatternsFormedAndFormingOnly})
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True, True, True, True, True}
+        InitializeSystemMeasurements(6, New String() {"Pivot Term", "Break Type", "Slope", "Length", "Correlation Coefficient", "Number of Pivots"})
+        InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
+    End Sub
+
 #Region " Description "
     'LINE TYPES
     'BREAK: A break is any line that is a supporting/resistance line of one slope
@@ -454,21 +465,21 @@ Public Class CPatternTrendlines
         ' color, and everything else uses the forming-line color.
         If oBlob.bIsExtension Then
             nColor = CShort(CTrendline.SignToData(nDirection) + nEXTENSION)
-        ElseIf nType = enuPatternType.enuPattern_reversal Then
+        ElseIf nType = enuPatternType.enuPatternFormed Then
             nColor = CShort(CTrendline.SignToData(nDirection))
         Else
             nColor = nFORMINGLINE
         End If
 
-        oLines.AddNewLine(nFirstRec, fFirstValue, nBreakRec, fBreakValue, nColor, enuBoxStyle.Solid, oData.oDP)
+        oLines.AddNewLine(nFirstRec, fFirstValue, nBreakRec, fBreakValue, nColor, enuBoxStyle.enuBoxStyleNone, oData.oDP)
 
         If mbDrawATRBand Then
             Dim aafBandValues()() As Single
             Dim aanBandRecs(1)() As Integer
             ReDim aafBandValues(1)
             modCommonPattern.ATRBands(mfATRMultiplier, nStartRec, nEndRec, dCoefA, dCoefB, aanBandRecs(1), aafBandValues(1), aanBandRecs(0), aafBandValues(0), oData, oIndicatorLib)
-            oLines.AddNewLine(aanBandRecs(1), aafBandValues(1), aanBandRecs(1).Length, nATRBAND, enuBoxStyle.Solid)
-            oLines.AddNewLine(aanBandRecs(0), aafBandValues(0), aanBandRecs(0).Length, nATRBAND, enuBoxStyle.Solid)
+            oLines.AddNewLine(aanBandRecs(1), aafBandValues(1), aanBandRecs(1).Length, nATRBAND, enuBoxStyle.enuBoxStyleNone)
+            oLines.AddNewLine(aanBandRecs(0), aafBandValues(0), aanBandRecs(0).Length, nATRBAND, enuBoxStyle.enuBoxStyleNone)
         End If
 
     End Sub
@@ -604,7 +615,7 @@ Public Class CPatternTrendlines
         ' mnPivotTerm is a bit mask. Bit 1 selects ShortCycle and each higher bit the next term
         ' value, up to LongCycle. Example: mask 5 selects the first and third terms.
         nPivotTermBit = 1
-        nPivotTerm = enuTerm.ShortCycle
+        nPivotTerm = enuTerm.enuTermShort
 
         Do
             If CBool(CInt(mnPivotTerm) And nPivotTermBit) Then
@@ -615,7 +626,7 @@ Public Class CPatternTrendlines
             nPivotTermBit <<= 1
 
             nPivotTerm = CType(nPivotTerm + 1, enuTerm)
-        Loop While nPivotTerm <= enuTerm.LongCycle
+        Loop While nPivotTerm <= enuTerm.enuTermLong
 
         ' Trims spare capacity once all terms are done.
         slPatternData.TrimToSize()
@@ -654,7 +665,7 @@ Public Class CPatternTrendlines
                 ' A line with a negative start or end record is dropped from the forming list
                 ' without being rebuilt.
                 If tPattern.tKey.nStartRec >= 0 AndAlso tPattern.tKey.nEndRec >= 0 Then
-                    oTL.Type = enuPatternType.enuPattern_TrendLine
+                    oTL.Type = enuPatternType.enuPatternForming
                     oTL.DataSelection = oBlob.nDataSelection
                     oTL.StepDir = 1
                     oTL.IndexFoundAt = tPattern.nFormRec
@@ -804,7 +815,7 @@ Public Class CPatternTrendlines
         If slPatternData.Contains(tKey) Then Return
 
         sName = Nothing
-        If oTL.Type = enuPatternType.enuPattern_reversal Then
+        If oTL.Type = enuPatternType.enuPatternFormed Then
             If oTL.FoundBounce Then
                 sName = "TLR"
                 nDirection = CType(-oTL.DataSign, enuSignalSign)
@@ -828,7 +839,7 @@ Public Class CPatternTrendlines
                 End If
                 fMeasure(enuMEAS.Break_Type) = 1
             End If
-        ElseIf oTL.Type = enuPatternType.enuPattern_TrendEnd Then
+        ElseIf oTL.Type = enuPatternType.enuPatternExpired Then
             sName = "EXP"
             nDirection = CType(0, enuSignalSign)
         Else
@@ -887,7 +898,7 @@ Public Class CPatternTrendlines
                         And bSlopeOK Then
                     AddNewPattern(nSlopeSign, sName, sSlopeSign, sNumPivots, sKey, PatternDescription(sKey), _
                                   Me.msName, tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec, _
-                                  enuPatternType.enuPattern_TrendEnd, CType(0, enuSignalSign), oBlob, abBlob, slPatternData, _
+                                  enuPatternType.enuPatternExpired, CType(0, enuSignalSign), oBlob, abBlob, slPatternData, _
                                   oTLData.oDP, fMeasure, mnPatternsToReturn, nMinDistance, nMaxDistance)
                 End If
                 oBlob.nIndexBreakRec = nIndexBreakRec
@@ -974,7 +985,7 @@ Public Class CPatternTrendlines
 
                 ' Trendline-type results go back to the forming list to be extended again; all
                 ' others are kept as finished. For a duplicate key the first entry is kept.
-                If tPattern.tKey.nType = enuPatternType.enuPattern_TrendLine Then
+                If tPattern.tKey.nType = enuPatternType.enuPatternForming Then
                     If slFormingData.Contains(tPattern.tKey) = False Then
                         slFormingData.Add(tPattern.tKey, tPattern)
                     End If

@@ -45,7 +45,7 @@ Public Class CTrendline
                     oOTDP.UpdateCalculations(0)
                     ' The calculation output is ordered high then low, the reverse of
                     ' enuDataSelection, hence the swapped indices below.
-                    oDPC = oOTDP.GetDPCalculation(enuDPCalculationType.nPivot2, nTerm, afCpxLimits)   'complexity
+                    oDPC = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, nTerm, afCpxLimits)   'complexity
                     ReDim Pivots.PivotFoundAt(1)
                     Pivots.PivotFoundAt(enuDataSelection.Low) = oDPC.ArrayIntegerData(1)
                     Pivots.PivotFoundAt(enuDataSelection.High) = oDPC.ArrayIntegerData(0)
@@ -54,11 +54,11 @@ Public Class CTrendline
                     ' The mode numbers are passed to indZigZag as they stand. A term outside these
                     ' three leaves mode 0.
                     Select Case nTerm
-                        Case enuTerm.[Short]
+                        Case enuTerm.enuTermShort
                             nVTpivotMode = 2
-                        Case enuTerm.Medium
+                        Case enuTerm.enuTermMedium
                             nVTpivotMode = 7
-                        Case enuTerm.[Long]
+                        Case enuTerm.enuTermLong
                             nVTpivotMode = 16
                     End Select
                     oIndicatorLib.indZigZag(0, NumRec, ArrData(enuDataSelection.High), ArrData(enuDataSelection.Low), nVTpivotMode, anPivotsHigh, anPivotsLow)
@@ -544,7 +544,7 @@ Public Class CTrendline
             Dim sNativeInfo As String = String.Empty
             Try
                 ' A flat line counts as Long.
-                Dir = CType(IIf(mfCoefB >= 0, enuDirection.[Long], enuDirection.[Short]), enuDirection)
+                Dir = CType(IIf(mfCoefB >= 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown), enuDirection)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -1819,7 +1819,7 @@ Public Class CTrendline
                         ' therefore keeps the line as it was before the candidate, with its
                         ' break/bounce at the bar before the pullback.
                         moTLClone.IndexBreakBounce = nNdxStart - iStepDir
-                        moTLClone.Type = enuPatternType.Full
+                        moTLClone.Type = enuPatternType.enuPatternExpired
                         moTLClone.IsValid = True
                         ' The refit through the candidate becomes this line. The candidate takes
                         ' the place of the last touch, and the line now runs to the pullback bar.
@@ -1919,14 +1919,14 @@ Public Class CTrendline
             ' Still inside the search range means the walk left through Exit While, so an event
             ' was found. This uses the same Xor form as the loop test.
             If nNdxStart <= mnNdxLastSearch Xor bReversed Then
-                mnType = enuPatternType.Truncated
+                mnType = enuPatternType.enuPatternFormed
             ElseIf nNdxStart >= oData.NumRec Then
                 ' Ran off the end of the data, so the last bar stands as the break/bounce index.
-                mnType = enuPatternType.Extended
+                mnType = enuPatternType.enuPatternForming
                 mnNdxBreakBounce = oData.NumRec - 1
             Else
                 ' Reached the search limit with no event.
-                mnType = enuPatternType.Full
+                mnType = enuPatternType.enuPatternExpired
                 mnNdxBreakBounce = mnNdxLastSearch
             End If
 

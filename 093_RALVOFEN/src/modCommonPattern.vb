@@ -145,9 +145,9 @@ Public Module modCommonPattern
                     ' A term code other than S, M or L leaves nTerm at whatever this instance held
                     ' before.
                     Select Case sTermCode
-                        Case "S" : nTerm = enuTerm.NST_SHORT
-                        Case "M" : nTerm = enuTerm.NST_MEDIUM
-                        Case "L" : nTerm = enuTerm.NST_LONG
+                        Case "S" : nTerm = enuTerm.enuTermShort
+                        Case "M" : nTerm = enuTerm.enuTermMedium
+                        Case "L" : nTerm = enuTerm.enuTermLong
                     End Select
 
                     ' oBlob, afMeasurments and the distance limits are not restored here and keep
@@ -337,13 +337,13 @@ Public Module modCommonPattern
     Public Function NormalizedSlope(ByVal oTLData As CTrendline.structData, ByVal fSlope As Single) As Single
         Dim sError As String = String.Empty
         Try
-            If oTLData.oDP.Periodicity = enuPeriodicity.NSP_WEEKLY Then
+            If oTLData.oDP.Periodicity = enuPeriodicity.enuPeriodWeekly Then
                 ' With Compression 5 the intraday factor is 60/5 × 6.5 = 78, so an intraday slope
                 ' of 0.01 becomes 0.78 and then 195 after the ×250. A daily slope of 0.01 returns
                 ' 2.5 and a weekly one 12.5. Periodicities other than weekly and intraday get only
                 ' the ×250.
                 fSlope *= 5
-            ElseIf oTLData.oDP.Periodicity = enuPeriodicity.NSP_INTRADAY Then
+            ElseIf oTLData.oDP.Periodicity = enuPeriodicity.enuPeriodMinutes Then
                 fSlope = fSlope * (60 / oTLData.oDP.Compression) * 6.5
             End If
 
@@ -436,11 +436,11 @@ Public Module modCommonPattern
             If nLength <= 16 Then
                 ' Lengths up to 16 are short, 17 to 32 medium, and above 32 long; zero and
                 ' negative lengths count as short.
-                Return enuTerm.NST_SHORT
+                Return enuTerm.enuTermShort
             ElseIf nLength <= 32 Then
-                Return enuTerm.NST_MEDIUM
+                Return enuTerm.enuTermMedium
             End If
-            Return enuTerm.NST_LONG
+            Return enuTerm.enuTermLong
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(ex, Err.Number, Err.Description, _

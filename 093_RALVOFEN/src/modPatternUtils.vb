@@ -104,14 +104,14 @@ Public Module modPatternUtils
         Dim sDescription As String
 
         Try
-            If anDir(nRec) = enuDirection.Down AndAlso fLoShadowOne > 2 * Math.Abs(fBodyOne) And fUpShadowOne < 0.3 * Math.Abs(fBodyOne) Then
+            If anDir(nRec) = enuDirection.enuDirectionDown AndAlso fLoShadowOne > 2 * Math.Abs(fBodyOne) And fUpShadowOne < 0.3 * Math.Abs(fBodyOne) Then
                 ' The order here matters. Grow the array, set the code, then AddPattern appends to
                 ' the code. AddResult builds the key and grows atResults. Only then do the
                 ' measurements exist to be sized, and the counter moves last because every step
                 ' indexes by it.
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "H" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long line signal
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -150,10 +150,10 @@ Public Module modPatternUtils
         Dim sDescription As String
 
         Try
-            If anDir(nRec) = enuDirection.Up AndAlso fLoShadowOne > 2 * Math.Abs(fBodyOne) And fUpShadowOne < 0.3 * Math.Abs(fBodyOne) Then
+            If anDir(nRec) = enuDirection.enuDirectionUp AndAlso fLoShadowOne > 2 * Math.Abs(fBodyOne) And fUpShadowOne < 0.3 * Math.Abs(fBodyOne) Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "H" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short line signal
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Negative, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuShort, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -202,7 +202,7 @@ Public Module modPatternUtils
 
             ' Piercing, engulfing, harami, inverted hammer and doji star all require a falling
             ' market at nRec. Counterattack and kicking are tested below it with their own checks.
-            If anDir(nRec) = enuDirection.Down Then 'Down
+            If anDir(nRec) = enuDirection.enuDirectionDown Then 'Down
                 ' Piercing: a falling bar, then a rising bar that opens below the prior low. It
                 ' closes above the prior body's midpoint but below the prior open. For example, a
                 ' prior bar 20 to 16 has midpoint 18, so an open at 15 and a close at 19
@@ -215,7 +215,7 @@ Public Module modPatternUtils
                 fUpShadowOne < 0.3 * Math.Abs(fBodyOne) Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "P" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long line signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -237,7 +237,7 @@ Public Module modPatternUtils
                 Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "E"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -260,7 +260,7 @@ Public Module modPatternUtils
                 Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "R" 'Harami
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -285,7 +285,7 @@ Public Module modPatternUtils
                 Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "I" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long line signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -306,7 +306,7 @@ Public Module modPatternUtils
                 Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "J" 'Doji Star
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -324,14 +324,14 @@ Public Module modPatternUtils
             ' within 1/8 of the current body, and the current body must be the larger one. For
             ' example, a body of 8 allows closes at most 1 apart.
             If (nCandleType = enuCandleType.CounterAttackBull Or nCandleType = enuCandleType.All) _
-                AndAlso (anDir(nRec - 1) = enuDirection.Down _
+                AndAlso (anDir(nRec - 1) = enuDirection.enuDirectionDown _
                 AndAlso fBodyTwo < 0 And fBodyOne > 0 And _
                 System.Math.Abs(afClose(nRec) - afClose(nRec - 1)) < fBodyOne / 8 And _
                 fBodyOne > System.Math.Abs(fBodyTwo)) _
             Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "C" 'Counterattack
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -355,7 +355,7 @@ Public Module modPatternUtils
                 Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "K" 'Kicking Bullish
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -401,7 +401,7 @@ Public Module modPatternUtils
             afOpen = oDP.ArrOpen()
             afHigh = oDP.ArrHigh()
 
-            If anDir(nRec) = enuDirection.Up Then 'Up
+            If anDir(nRec) = enuDirection.enuDirectionUp Then 'Up
                 ' Dark cloud cover: a rising bar, then a falling bar that opens above the prior
                 ' high. It closes below the prior body's midpoint but above the prior open, with a
                 ' lower shadow under 0.3 of its body.
@@ -414,7 +414,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "P" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short line signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -434,7 +434,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "E"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -454,7 +454,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "R" 'Harami
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -478,7 +478,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "I" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short line signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -497,7 +497,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "J"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -514,14 +514,14 @@ Public Module modPatternUtils
             ' Counterattack bearish mirrors the bullish test. The closes must lie within 1/8 of
             ' the current falling body, and that body must exceed the prior rising one.
             If (nCandleType = enuCandleType.CounterAttackBear Or nCandleType = enuCandleType.All) _
-                AndAlso (anDir(nRec - 1) = enuDirection.Up _
+                AndAlso (anDir(nRec - 1) = enuDirection.enuDirectionUp _
                 AndAlso fBodyTwo > 0 And fBodyOne < 0 And _
                 Math.Abs(afClose(nRec) - afClose(nRec - 1)) < Math.Abs(fBodyOne) / 8 And _
                 Math.Abs(fBodyOne) > fBodyTwo) _
                 Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "C"
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -545,7 +545,7 @@ Public Module modPatternUtils
                 Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "K" 'Kicking Bearish
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.Negative, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 2, enuSignalSign.enuShort, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -594,7 +594,7 @@ Public Module modPatternUtils
             afHigh = oDP.ArrHigh()
             afLow = oDP.ArrLow()
 
-            If anDir(nRec) = enuDirection.Down Then 'Down
+            If anDir(nRec) = enuDirection.enuDirectionDown Then 'Down
 
                 ' Morning star: a falling bar, then a middle body lying wholly below its close and
                 ' under 1/3 its size. A rising bar then closes above the first bar's midpoint. For
@@ -608,7 +608,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "M" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -623,7 +623,7 @@ Public Module modPatternUtils
             End If
 
             ' The next three tests depend on the direction two records back, not at nRec.
-            If anDir(nRec - 2) = enuDirection.Down Then 'Down
+            If anDir(nRec - 2) = enuDirection.enuDirectionDown Then 'Down
                 ' Three inside up: a rising second body sits inside the falling first body, and a
                 ' rising third bar closes above the second close.
                 If (nCandleType = enuCandleType.ThreeInsideUp Or nCandleType = enuCandleType.All) _
@@ -635,7 +635,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "U" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long line signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -658,7 +658,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "O" & CStr(IIf(bCPRM3, "L", "")) 'Three Outside Up
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -681,7 +681,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "B"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Positive, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuLong, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -711,7 +711,7 @@ Public Module modPatternUtils
                 Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "3" & CStr(IIf(bCPRM3, "L", "")) 'Three White Soldiers
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -736,7 +736,7 @@ Public Module modPatternUtils
                 afClose(nRec) < afLow(nRec - 1)) Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "T"
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -785,7 +785,7 @@ Public Module modPatternUtils
             afHigh = oDP.ArrHigh()
             afLow = oDP.ArrLow()
 
-            If anDir(nRec) = enuDirection.Up Then 'UP
+            If anDir(nRec) = enuDirection.enuDirectionUp Then 'UP
                 If (nCandleType = enuCandleType.EveningStar Or nCandleType = enuCandleType.All) _
                    AndAlso (fBodyThree > 0 And _
                         afClose(nRec - 2) < CSng(IIf(fBodyTwo < 0, afClose(nRec - 1), afOpen(nRec - 1))) And _
@@ -795,7 +795,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "M" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -809,7 +809,7 @@ Public Module modPatternUtils
 
             End If
 
-            If anDir(nRec - 2) = enuDirection.Up Then 'UP
+            If anDir(nRec - 2) = enuDirection.enuDirectionUp Then 'UP
                 If (nCandleType = enuCandleType.ThreeInsideDown Or nCandleType = enuCandleType.All) _
                    AndAlso (fBodyThree > 0 And fBodyTwo < 0 And _
                     afOpen(nRec - 2) < afClose(nRec - 1) And _
@@ -819,7 +819,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "U" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -840,7 +840,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "O" & CStr(IIf(bCPRM3, "S", "")) 'Three Outside Down
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -862,7 +862,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "B"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 1, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -892,7 +892,7 @@ Public Module modPatternUtils
                 Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "3" & CStr(IIf(bCPRM3, "S", "")) 'Three Black Crows
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -917,7 +917,7 @@ Public Module modPatternUtils
                     Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "S" & CStr(IIf(bCPRM3, "S", "")) 'S identifies the short signal
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -940,7 +940,7 @@ Public Module modPatternUtils
                     afClose(nRec) > afHigh(nRec - 1)) Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "T"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -994,7 +994,7 @@ Public Module modPatternUtils
             ' body with the last closing below the first of them, then a rising bar closing above
             ' the prior open. For example, a first body of 10 limits each middle body to under 5.
             If (nCandleType = enuCandleType.ThreeMethodsBull Or nCandleType = enuCandleType.All) _
-                   AndAlso (anDir(nRec - 3) = enuDirection.Up AndAlso fBodyOne > 0 And fBodyTwo < 0 And _
+                   AndAlso (anDir(nRec - 3) = enuDirection.enuDirectionUp AndAlso fBodyOne > 0 And fBodyTwo < 0 And _
                     fBodyThree < 0 And fBodyFour < 0 And fBodyFive > 0 And _
                     Math.Abs(fBodyFour) < fBodyFive / 2 And _
                     Math.Abs(fBodyThree) < fBodyFive / 2 And _
@@ -1003,7 +1003,7 @@ Public Module modPatternUtils
                     afClose(nRec) > afOpen(nRec - 1)) Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "D"
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 5, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 5, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -1026,7 +1026,7 @@ Public Module modPatternUtils
                         Math.Abs(afClose(nRec - 2) - afClose(nRec)) < CSng(IIf(Math.Abs(fBodyThree) > Math.Abs(fBodyOne), Math.Abs(fBodyThree), Math.Abs(fBodyOne))) / 8) Then
                 ReDim Preserve atPatternData(nNumPatterns)
                 atPatternData(nNumPatterns).sPatternCode = "S" & CStr(IIf(bCPRM3, "L", "")) 'L identifies the long signal
-                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.Positive, bCPRM3)
+                AddPattern(atPatternData, nNumPatterns, oDP, nRec, 3, enuSignalSign.enuLong, bCPRM3)
                 sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                 atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                 atResults(nNumPatterns).sPatternName = sName
@@ -1059,7 +1059,7 @@ Public Module modPatternUtils
             afClose = oDP.ArrClose()
             afOpen = oDP.ArrOpen()
 
-            If anDir(nRec - 3) = enuDirection.Down Then 'Down
+            If anDir(nRec - 3) = enuDirection.enuDirectionDown Then 'Down
                 If (fBodyOne < 0 And fBodyTwo > 0 And fBodyThree > 0 And _
                     fBodyFour > 0 And fBodyFive < 0 And _
                     fBodyFour < Math.Abs(fBodyFive) / 2 And _
@@ -1069,7 +1069,7 @@ Public Module modPatternUtils
                     afClose(nRec) < afOpen(nRec - 1)) Then
                     ReDim Preserve atPatternData(nNumPatterns)
                     atPatternData(nNumPatterns).sPatternCode = "D"
-                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 5, enuSignalSign.Negative, bCPRM3)
+                    AddPattern(atPatternData, nNumPatterns, oDP, nRec, 5, enuSignalSign.enuShort, bCPRM3)
                     sDescription = AddResult(atPatternData, nNumPatterns, atResults, bCPRM3)
                     atResults(nNumPatterns).sDescription = GetDescription(sDescription)
                     atResults(nNumPatterns).sPatternName = sName
@@ -1106,13 +1106,13 @@ Public Module modPatternUtils
             .nEndRec = nEndRec
             .dEndDate = oDP.Date(nEndRec)
             ' The term is always Medium, so every key built from this record starts with "M".
-            .nTerm = enuTerm.Medium
+            .nTerm = enuTerm.enuTermMedium
             .nDirection = nDirection
 
             ' The suffix is "L" or "S" plus the bar count, e.g. "S2" for a 2-bar bearish hit. When
             ' bCPRM3 is True it starts the slope code. Otherwise it is appended to the pattern
             ' code, so "H" becomes "HL1" or "HS1".
-            sPatternCode = CStr(IIf(.nDirection = enuSignalSign.Positive, "L", "S")) & nBars
+            sPatternCode = CStr(IIf(.nDirection = enuSignalSign.enuLong, "L", "S")) & nBars
             If bCPRM3 Then
                 .sSlopeCode = sPatternCode
             Else
@@ -1140,7 +1140,7 @@ Public Module modPatternUtils
                     .sTimeCode = GetBarIncrement(oDP, nEndRec) & GetBarIncrement(oDP, nEndRec - 1) & GetBarIncrement(oDP, nEndRec - 2) & GetBarIncrement(oDP, nEndRec - 3) & GetBarIncrement(oDP, nEndRec - 4)
             End Select
 
-            .nType = enuPatternType.Weak
+            .nType = enuPatternType.enuPatternFormed
         End With
     End Sub
 
@@ -1484,7 +1484,7 @@ Public Module modPatternUtils
                 ' The form date and the end date are both the last bar of the pattern.
                 atResults(nNumPatterns).dEndDate = .dEndDate
                 atResults(nNumPatterns).nDirection = .nDirection
-                atResults(nNumPatterns).nType = enuPatternType.Weak
+                atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
 
                 atResults(nNumPatterns).anBlobData = Nothing
                 atResults(nNumPatterns).bCPRM3 = bCPRM3
@@ -1548,11 +1548,11 @@ Public Module modPatternUtils
     Private Function TermToString(ByVal nTerm As enuTerm) As String
 
         Select Case nTerm
-            Case enuTerm.Long
+            Case enuTerm.enuTermLong
                 Return "L"
-            Case enuTerm.Medium
+            Case enuTerm.enuTermMedium
                 Return "M"
-            Case enuTerm.Short
+            Case enuTerm.enuTermShort
                 Return "S"
             Case Else
                 ' Any other term gives Nothing, which concatenates as "". The key would then start
@@ -1698,7 +1698,7 @@ Public Module modPatternUtils
     ''' (nXPivot, fPivot). Among the lines that clear every body by one tick, it keeps the one with
     ''' the smallest total gap.
     ''' </summary>
-    Public Function FitTrendline(ByVal afOpen() As Single, ByVal afClose() As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal nXPivot As Integer, ByVal fPivot As Single, ByVal dTickSize As Double, ByVal bSupport As Boolean, ByRef fA As Single, ByRef fB As Single, ByRef fY0 As Single, ByRef fYF As Single, ByRef nXSecondPivot As Integer) As Single
+    Public Function FitTrendline(ByVal afOpen() As Single, ByVal afClose() As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal nXPivot As Integer, ByVal fPivot As Single, ByVal dTickSize As Double, ByVal bSupport As Boolean, Optional ByRef fA As Single = 0, Optional ByRef fB As Single = 0, Optional ByRef fY0 As Single = 0, Optional ByRef fYF As Single = 0, Optional ByRef nXSecondPivot As Integer = 0) As Single
         'Note: this routine DOES NOT modify the afOpen and afClose arrays
 
         Dim Y As Single

@@ -4,7 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.IO
 Imports ZenveLor
 Imports OTError = ZenveLor.modOTError
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions

@@ -230,6 +230,16 @@ Public Class CAIResult
     Private mnBin As Integer
     Private mbBoolOperator As Boolean
 
+    Public Sub New(ByVal bSystem As Boolean, ByVal fValue As Single)
+        mbSystem = bSystem
+        mfValue = fValue
+    End Sub
+
+    Public Sub New(ByVal bSystem As Boolean, ByVal fValue As Single, ByVal bCondition As Boolean)
+        Me.New(bSystem, fValue)
+        mbCondition = bCondition
+    End Sub
+
 
     Public Property SystemBased() As Boolean
         Get
@@ -454,6 +464,24 @@ End Class
     Implements ISerializable
     Private moDataTable As System.Data.DataTable
 
+    Public Sub New(ByVal oDataTable As DataTable)
+        moDataTable = oDataTable
+    End Sub
+
+    ''' <summary>Rebuilds the table from what GetObjectData wrote.</summary>
+    Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext)
+        Dim oColNames As ArrayList = CType(oData.GetValue("ColNames", GetType(ArrayList)), ArrayList)
+        Dim oColTypes As ArrayList = CType(oData.GetValue("ColTypes", GetType(ArrayList)), ArrayList)
+        Dim oRows As ArrayList = CType(oData.GetValue("DataRows", GetType(ArrayList)), ArrayList)
+        moDataTable = New DataTable
+        For i As Integer = 0 To oColNames.Count - 1
+            moDataTable.Columns.Add(CStr(oColNames(i)), Type.GetType(CStr(oColTypes(i))))
+        Next
+        For Each aoItems As Object() In oRows
+            moDataTable.Rows.Add(aoItems)
+        Next
+    End Sub
+
     Public ReadOnly Property DataTable() As DataTable
         Get
             Dim sTmp As String = String.Empty
@@ -498,5 +526,23 @@ End Class
 
         End Try
         Return oResult
+    End Function
+End Class
+
+''' <summary>
+''' Lets BinaryFormatter read data written by another version of the program: a type is looked up
+''' by its name among the loaded assemblies, whatever version the data names.
+''' </summary>
+Friend Class CDeserializationBinder
+    Inherits System.Runtime.Serialization.SerializationBinder
+
+    Public Overrides Function BindToType(ByVal sAssemblyName As String, ByVal sTypeName As String) As Type
+        Dim oType As Type = Type.GetType(sTypeName)
+        If oType IsNot Nothing Then Return oType
+        For Each oAssembly As System.Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
+            oType = oAssembly.GetType(sTypeName)
+            If oType IsNot Nothing Then Return oType
+        Next
+        Return Type.GetType(sTypeName & ", " & sAssemblyName)
     End Function
 End Class

@@ -71,7 +71,7 @@ Public Class CBusy
 
         If Not mfrmMouseForm Is Nothing Then
             If mfrmMouseForm.MousePointer <> oMouse(nIndex).nMousePointer Then mfrmMouseForm.MousePointer = oMouse(nIndex).nMousePointer
-            If oMouse(nIndex).nMousePointer = enuMousePointers.CustomIcon Then
+            If oMouse(nIndex).nMousePointer = enuMousePointers.enuCustom Then
                 If Not mfrmMouseForm.MouseIcon Is oMouse(nIndex).icMouseIcon Then
                     ' The form takes an OLE picture, so the Cursor is converted before it is
                     ' assigned.
@@ -128,8 +128,8 @@ NORMAL_EXIT:
         Try
             mnIndex = 0
             ' This also replaces any default chosen through DefaultMousePointer.
-            maMouse(0).nMousePointer = enuMousePointers.DefaultPointer
-            If Not mfrmMouseForm Is Nothing Then mfrmMouseForm.MousePointer = enuMousePointers.DefaultPointer
+            maMouse(0).nMousePointer = enuMousePointers.enuDefault
+            If Not mfrmMouseForm Is Nothing Then mfrmMouseForm.MousePointer = enuMousePointers.enuDefault
 NORMAL_EXIT:
             Exit Sub
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), SAVE_ERROR_INFO)
@@ -202,7 +202,7 @@ NORMAL_EXIT:
             'Bump the pointer
             If mnIndex < MAX_DEPTH Then
                 mnIndex = mnIndex + 1
-                maMouse(mnIndex).nMousePointer = enuMousePointers.HourGlass
+                maMouse(mnIndex).nMousePointer = enuMousePointers.enuHourGlass
                 Call UpdateMouse()
             End If
 NORMAL_EXIT:
@@ -263,7 +263,7 @@ NORMAL_EXIT:
             'set the custom mouse icon
             If mnIndex < MAX_DEPTH Then
                 mnIndex = mnIndex + 1
-                maMouse(mnIndex).nMousePointer = enuMousePointers.CustomIcon
+                maMouse(mnIndex).nMousePointer = enuMousePointers.enuCustom
                 maMouse(mnIndex).icMouseIcon = oIcon
                 Call UpdateMouse()
             End If
@@ -299,7 +299,7 @@ NORMAL_EXIT:
                         Me.MouseIcon = New Cursor(oStream)
                         oStream.Dispose()
                     Else
-                        Pointer = enuMousePointers.PointerNo
+                        Pointer = enuMousePointers.enuNoDrop
                     End If
                 Else
                     ' Pops the drag level. This assumes no other level was pushed on top of it
@@ -337,7 +337,7 @@ NORMAL_EXIT:
                     Me.MouseIcon = New Cursor(oStream)
                     oStream.Dispose()
                 Else
-                    Pointer = enuMousePointers.PointerNo
+                    Pointer = enuMousePointers.enuNoDrop
                 End If
             End If
             mbDropSupported = bDropSupported
@@ -468,7 +468,7 @@ NORMAL_EXIT:
             If gfrmThreadSynch.InvokeRequired() Then
                 gfrmThreadSynch.BeginInvoke(New DelegateThreadSynchSubString(AddressOf ProcessMajorSet), New Object() {sProcessMajor})
             Else
-                If goGlobals.Mode = enuMode.GMode Then
+                If goGlobals.Mode = enuMode.GAME_MODE Then
                     If msGameSymbol.Length > 0 Then
                         ' Replaces every case-sensitive occurrence of the symbol when it appears
                         ' as a separate word between spaces. With symbol "XYZ", "Loading XYZ data"

@@ -25,6 +25,17 @@ Partial Public Class CCommandLineArguments
 	''' parsing.
 	''' </summary>
 	Private mcolMatches As MatchCollection
+
+	''' <summary>The arguments of this program's command line.</summary>
+	Public Sub New()
+		Me.New(Microsoft.VisualBasic.Command())
+	End Sub
+
+	Public Sub New(ByVal sCommandLine As String)
+		msCommand = sCommandLine
+		ReDim masArguments(-1)
+		ReDim mabData(-1)
+	End Sub
 	
 	'
 	'Adds an argument to the list.

@@ -427,6 +427,36 @@ Public Class CCommissions
     End Property
 
     ''' <summary>
+    ''' Writes the fields in the order ICommissions_FromBinary reads them back.
+    ''' </summary>
+    Private Sub ICommissions_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements ZenveLor.ICommissions.ToBinary
+        oWriter.Write(mdCommissionStocks)
+        oWriter.Write(CShort(mnCommissionTypeStocks))
+        oWriter.Write(CShort(mnCommissionReferenceStocks))
+
+        oWriter.Write(mbIncrementalCommissionEnabled)
+        oWriter.Write(mdIncrementalCommission)
+        oWriter.Write(CShort(mnIncrementalCommissionType))
+        oWriter.Write(mnIncrementalCommissionLimit)
+
+        oWriter.Write(mbMaxCommissionEnabled)
+        oWriter.Write(mdMaxCommission)
+        oWriter.Write(CShort(mnMaxCommissionType))
+        oWriter.Write(mbMinCommissionEnabled)
+        oWriter.Write(mdMinCommission)
+
+        oWriter.Write(mdCommissionFunds)
+        oWriter.Write(CShort(mnCommissionTypeFunds))
+
+        oWriter.Write(mdCommissionFutures)
+        oWriter.Write(CShort(mnCommissionTypeFutures))
+        oWriter.Write(CShort(mnCommissionReferenceFutures))
+
+        oWriter.Write(mdCommissionOptionsPerContract)
+        oWriter.Write(mdCommissionOptionsPerTrade)
+    End Sub
+
+    ''' <summary>
     ''' Private but declared as the interface member, so it is reachable only through an
     ''' ICommissions reference. It has no Try block, so a short or closed stream throws to the
     ''' caller with earlier fields already overwritten.
@@ -472,7 +502,7 @@ Public Class CCommissions
     ''' properties. If the source is Nothing, the first member access throws inside the Try. If
     ''' anything throws partway, the fields already copied stay overwritten.
     ''' </summary>
-    Public Sub SetCommissions(ByVal oCommissions As ICommissions)
+    Public Sub SetCommissions(ByVal oCommissions As ICommissions) Implements ICommissions.SetCommissions
         Dim EM = String.Empty
         Try
             With oCommissions
@@ -520,7 +550,7 @@ Public Class CCommissions
 
     ' Calculating Commissions Utility...
     Public Function CalculateCommissions(ByVal oProfitData As IProfitData, ByVal nSymbolType As enuSymbolType, _
-         ByVal dQuantity As Double, ByVal dPrice As Double, ByVal bEntry As Boolean) As Double
+         ByVal dQuantity As Double, ByVal dPrice As Double, ByVal bEntry As Boolean) As Double Implements ICommissions.CalculateCommissions
 
         ' Returns the commission for one trade. The sign of dQuantity is ignored throughout.
         ' bEntry matters only for currencies, and oProfitData is used only for currencies.
@@ -539,16 +569,16 @@ Public Class CCommissions
                 ' TYPE_FUTURE is priced with the stock settings, including tiers, max and min.
                 ' Index, commodity and bond futures use the separate futures settings further
                 ' down.
-                Case enuSymbolType.TYPE_STOCK, _
-                    enuSymbolType.TYPE_FUTURE, _
-                    enuSymbolType.TYPE_INDEX, _
-                    enuSymbolType.TYPE_RIGHTS, _
-                    enuSymbolType.TYPE_WARRANT                            ' Stock, Futures, Index, Rights, Warrants  
+                Case enuSymbolType.enuSymbolTypeStock, _
+                    enuSymbolType.enuSymbolTypeFuture, _
+                    enuSymbolType.enuSymbolTypeIndex, _
+                    enuSymbolType.enuSymbolTypeStockSpread, _
+                    enuSymbolType.enuSymbolTypeOptionableEquity                            ' Stock, Futures, Index, Rights, Warrants  
                     ' Calculating Commissions Stocks
                     Select Case mnCommissionTypeStocks
-                        Case enuCalculationMethod.CM_ABSOLUTE
+                        Case enuCalculationMethod.enuCalculationMethodNet
                             dCommissionOnQuantity = mdCommissionStocks
-                        Case enuCalculationMethod.CM_PERCENTAGE
+                        Case enuCalculationMethod.enuCalculationMethodPercent
                             ' A percentage rate gives an amount for one unit. For example, 0.1 at
                             ' price 50 gives 0.05 per unit.
                             dCommissionOnQuantity = mdCommissionStocks / 100.0 * dPrice
@@ -557,7 +587,7 @@ Public Class CCommissions
                     Select Case mnCommissionReferenceStocks
                         ' Only per-contract pricing scales by quantity, and only this branch
                         ' applies the incremental tier.
-                        Case enuCommissionReference.CMR_PER_CONTRACT
+                        Case enuCommissionReference.enuShareContract
                             ' When the quantity equals the limit, the Else branch applies, and it
                             ' gives the same result as the tier formula would.
                             If mbIncrementalCommissionEnabled And (Math.Abs(dQuantity) > mnIncrementalCommissionLimit) Then
@@ -565,13 +595,13 @@ Public Class CCommissions
                                 ' base per-unit amount.
                                 dCommissionOnQuantity *= CDbl(mnIncrementalCommissionLimit)
                                 Select Case mnIncrementalCommissionType
-                                    Case enuCalculationMethod.CM_ABSOLUTE
+                                    Case enuCalculationMethod.enuCalculationMethodNet
                                         ' Example: base 0.01 per unit, limit 1000, incremental
                                         ' 0.005 and quantity -1500 give 0.01 × 1000 + 0.005 × 500
                                         ' = 12.5.
                                         dIncrementalCommission = mdIncrementalCommission * _
                                             (Math.Abs(dQuantity) - CDbl(mnIncrementalCommissionLimit))
-                                    Case enuCalculationMethod.CM_PERCENTAGE
+                                    Case enuCalculationMethod.enuCalculationMethodPercent
                                         ' The units above the limit are charged the incremental
                                         ' rate as a percentage of price. For example, 0.05 × 500 /
                                         ' 100 × 50 = 12.5.
@@ -588,7 +618,7 @@ Public Class CCommissions
                         ' Per trade, the per-unit amount is used unscaled as the whole commission.
                         ' In percentage mode that is the percentage of one unit's price, not of
                         ' the trade value.
-                        Case enuCommissionReference.CMR_PER_TRADE
+                        Case enuCommissionReference.enuTrade
                     End Select
 
                     ' Checking Maximum Commissions Stocks
@@ -596,9 +626,9 @@ Public Class CCommissions
                         ' The cap is applied to the result after tiering, whatever reference was
                         ' used.
                         Select Case mnMaxCommissionType
-                            Case enuCalculationMethod.CM_ABSOLUTE
+                            Case enuCalculationMethod.enuCalculationMethodNet
                                 dCommissionOnQuantity = Math.Min(dCommissionOnQuantity, mdMaxCommission)
-                            Case enuCalculationMethod.CM_PERCENTAGE
+                            Case enuCalculationMethod.enuCalculationMethodPercent
                                 ' A percentage cap is taken of the full trade value. For example,
                                 ' max 0.5 with price 50 and quantity 200 caps at 50.
                                 dCommissionOnQuantity = Math.Min(dCommissionOnQuantity, mdMaxCommission * dPrice * Math.Abs(dQuantity) / 100.0)
@@ -611,11 +641,11 @@ Public Class CCommissions
                     End If
                 ' Funds are never scaled by quantity and have no tier, cap or floor. The result is
                 ' the flat amount, or the percentage of one unit's price.
-                Case enuSymbolType.TYPE_FUND
+                Case enuSymbolType.enuSymbolTypeFund
                     Select Case mnCommissionTypeFunds
-                        Case enuCalculationMethod.CM_ABSOLUTE ' Funds 
+                        Case enuCalculationMethod.enuCalculationMethodNet ' Funds 
                             dCommissionOnQuantity = mdCommissionFunds
-                        Case enuCalculationMethod.CM_PERCENTAGE
+                        Case enuCalculationMethod.enuCalculationMethodPercent
                             dCommissionOnQuantity = mdCommissionFunds / 100.0 * dPrice
                     End Select
 
@@ -623,30 +653,30 @@ Public Class CCommissions
                 ' Options ignore every calculation-method setting: the per-contract charge times
                 ' the absolute quantity, plus a fixed per-trade charge. For example, 1.5 × 10 + 5
                 ' = 20.
-                Case enuSymbolType.TYPE_OPTION
+                Case enuSymbolType.enuSymbolTypeOption
                     dCommissionOnQuantity = mdCommissionOptionsPerContract * Math.Abs(dQuantity) + _
                                             mdCommissionOptionsPerTrade
                 ' Same base and reference handling as the stock group, but with no incremental
                 ' tier, maximum or minimum.
-                Case enuSymbolType.TYPE_INDEXFUTURE, _
-                    enuSymbolType.TYPE_COMMODITYFUTURE, _
-                    enuSymbolType.TYPE_BONDFUTURE
+                Case enuSymbolType.enuSymbolTypeFutureSpread, _
+                    enuSymbolType.enuSymbolTypeCommodity, _
+                    enuSymbolType.enuSymbolTypeFuture
 
                     Select Case mnCommissionTypeFutures
-                        Case enuCalculationMethod.CM_ABSOLUTE
+                        Case enuCalculationMethod.enuCalculationMethodNet
                             dCommissionOnQuantity = mdCommissionFutures
-                        Case enuCalculationMethod.CM_PERCENTAGE
+                        Case enuCalculationMethod.enuCalculationMethodPercent
                             dCommissionOnQuantity = mdCommissionFutures / 100.0 * dPrice
                     End Select
 
                     Select Case mnCommissionReferenceFutures
-                        Case enuCommissionReference.CMR_PER_CONTRACT
+                        Case enuCommissionReference.enuShareContract
                             dCommissionOnQuantity *= Math.Abs(dQuantity)
-                        Case enuCommissionReference.CMR_PER_TRADE
+                        Case enuCommissionReference.enuTrade
                         ' An unknown reference leaves the amount unscaled, the same as per trade.
                         Case Else
                     End Select
-                Case enuSymbolType.TYPE_CURRENCY
+                Case enuSymbolType.enuSymbolTypeForex
                     ' Currency commission is charged on entry only, so exits return 0.
                     If bEntry Then
                         ' The price is narrowed to Single before the forex calculation. Double

@@ -122,11 +122,11 @@ Public Class CEventProcessingManager
             SyncLock moEventsPriority
                 If moEventsPriority.ContainsKey(nEvent) = False Then
                     ' An event with no raising source reports low priority.
-                    Return ZenveLor.enuEventPriority.LOWPRIORITY
+                    Return ZenveLor.enuEventPriority.enuPriorityLowest
                 End If
                 ' Any single source is enough for normal priority. The number of sources does not
                 ' raise it further.
-                Return ZenveLor.enuEventPriority.NORMALPRIORITY
+                Return ZenveLor.enuEventPriority.enuPriorityHighest
             End SyncLock
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)

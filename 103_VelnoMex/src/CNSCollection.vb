@@ -24,7 +24,7 @@ Public Class CNSCollection
     ''' Keys must all be comparable with one another, because the list sorts on insert. A duplicate
     ''' key or a Nothing key makes Add throw. Each insert shifts the index of every entry after it.
     ''' </summary>
-    Public Sub Add(ByVal oKey As Object, ByVal oValue As Object)
+    Public Sub Add(ByVal oKey As Object, ByVal oValue As Object) Implements INSCollection.Add
         Dim sNative As String = String.Empty
 
         ' The filter runs before the stack unwinds, so GetExceptionPointers can still reach the
@@ -37,7 +37,7 @@ Public Class CNSCollection
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
         End Try
     End Sub
-    Public Overridable Sub Clear()
+    Public Overridable Sub Clear() Implements INSCollection.Clear
         Dim sNative As String = String.Empty
 
         Try
@@ -50,7 +50,7 @@ Public Class CNSCollection
     ''' <summary>
     ''' SortedList.Contains tests keys, not values, whatever the parameter is called.
     ''' </summary>
-    Public Function Contains(ByVal oValue As Object) As Boolean
+    Public Function Contains(ByVal oValue As Object) As Boolean Implements INSCollection.Contains
         Dim sNative As String = String.Empty
 
         Try
@@ -82,7 +82,7 @@ Public Class CNSCollection
     ''' order. A collection keyed by integers must pass its keys as Object to reach the key
     ''' overload.
     ''' </summary>
-    Public Property Item(ByVal nIndex As Integer) As Object
+    Public Property Item(ByVal nIndex As Integer) As Object Implements INSCollection.Item
         Get
             Dim sNative As String = String.Empty
 
@@ -103,7 +103,7 @@ Public Class CNSCollection
     ''' Get returns Nothing for a key that is not present. Set adds the key when it is missing
     ''' instead of throwing.
     ''' </summary>
-    Public Property Item(ByVal oKey As Object) As Object
+    Public Property Item(ByVal oKey As Object) As Object Implements INSCollection.Item
         Get
             Dim sNative As String = String.Empty
 
@@ -118,7 +118,7 @@ Public Class CNSCollection
             moCollection.Item(oKey) = oValue
         End Set
     End Property
-    Public ReadOnly Property Key(ByVal nIndex As Integer) As Object
+    Public ReadOnly Property Key(ByVal nIndex As Integer) As Object Implements INSCollection.Key
         Get
             Dim sNative As String = String.Empty
 
@@ -133,7 +133,7 @@ Public Class CNSCollection
     ''' <summary>
     ''' The same overload rule as Item applies: an Integer removes by position, not by key.
     ''' </summary>
-    Public Sub Remove(ByVal nIndex As Integer)
+    Public Sub Remove(ByVal nIndex As Integer) Implements INSCollection.Remove
         Dim sNative As String = String.Empty
 
         Try
@@ -143,7 +143,7 @@ Public Class CNSCollection
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
         End Try
     End Sub
-    Public Sub Remove(ByVal oKey As Object)
+    Public Sub Remove(ByVal oKey As Object) Implements INSCollection.Remove
         Dim sNative As String = String.Empty
 
         Try
@@ -216,7 +216,7 @@ Public Class CNSCollection
     ''' <summary>
     ''' Returns -1 for a missing key, but 0 after a logged failure, and 0 is also a valid index.
     ''' </summary>
-    Public Function IndexOfKey(ByVal oKey As Object) As Integer
+    Public Function IndexOfKey(ByVal oKey As Object) As Integer Implements INSCollection.IndexOfKey
         Dim sNative As String = String.Empty
 
         Try
@@ -230,7 +230,7 @@ Public Class CNSCollection
     ''' <summary>
     ''' Values and Keys are live views, not copies, so they change as entries are added or removed.
     ''' </summary>
-    ReadOnly Property Values() As System.Collections.ICollection
+    ReadOnly Property Values() As System.Collections.ICollection Implements INSCollection.Values
         Get
             Dim sNative As String = String.Empty
 
@@ -243,7 +243,7 @@ Public Class CNSCollection
         End Get
     End Property
 
-    ReadOnly Property Keys() As System.Collections.ICollection
+    ReadOnly Property Keys() As System.Collections.ICollection Implements INSCollection.Keys
         Get
             Dim sNative As String = String.Empty
 

@@ -43,6 +43,22 @@ Public Class COrderSupport
     Private mbPaperBased As Boolean
     Private mfMaxLeverage As Single
 
+    Public Sub New()
+        mlistStocksEasyToBorrow = New List(Of String)
+        mlistAccounts = New List(Of String)
+        mcolMargin = New SortedList(Of String, Double)
+        mcolEquity = New SortedList(Of String, Double)
+        mcolBuyingPower = New SortedList(Of String, Double)
+        mcolAllocation = New SortedList(Of String, Double)
+        mcolStartingBalance = New SortedList(Of String, Double)
+        mcolOrderSupportInfo = New Dictionary(Of enuSymbolType, COrderSupportInfo)
+    End Sub
+
+    Public Sub New(ByVal sBroker As String)
+        Me.New()
+        msBroker = sBroker
+    End Sub
+
     ''' <summary>
     ''' Adding an account name that already exists does nothing, and the balances stored first are
     ''' kept. Repeating the call does not update them.
@@ -65,7 +81,7 @@ Public Class COrderSupport
     Private Sub AddToEasyToBorrowList(ByVal listSymbols As List(Of String), ByVal nSymbolType As enuSymbolType) Implements IOrderSupport.AddToEasyToBorrowList
 
         Select Case nSymbolType
-            Case enuSymbolType.Equity
+            Case enuSymbolType.enuSymbolTypeStock
                 With mlistStocksEasyToBorrow
                     .AddRange(listSymbols)
                 End With
@@ -147,7 +163,7 @@ Public Class COrderSupport
     Private Function IsEasyToBorrow(ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements IOrderSupport.IsEasyToBorrow
 
         Select Case nSymbolType
-            Case enuSymbolType.Equity
+            Case enuSymbolType.enuSymbolTypeStock
                 If mlistStocksEasyToBorrow.Count <> 0 AndAlso _
                         Not mlistStocksEasyToBorrow.Contains(sSymbol) Then
                     Return False
@@ -164,7 +180,7 @@ Public Class COrderSupport
     ''' The entry for the symbol type is created on first use. A repeated order type is ignored, and
     ''' its first settings are kept.
     ''' </summary>
-    Private Sub AddOrderTypeSupport(ByVal nSymbolType As enuSymbolType, ByVal nOrderType As IOrder.enuOrderType, ByVal anOrderActions() As IOrder.enuOrderAction, ByVal asOrderRoutes() As String, ByVal anOrderTIFs() As IOrder.enuTimeInForce, ByVal bAllowTimeTrigger As Boolean) Implements IOrderSupport.AddOrderTypeSupport
+    Private Sub AddOrderTypeSupport(ByVal nSymbolType As enuSymbolType, ByVal nOrderType As IOrder.enuOrderType, ByVal anOrderActions() As IOrder.enuOrderAction, ByVal asOrderRoutes() As String, ByVal anOrderTIFs() As IOrder.enuTimeInForce, Optional ByVal bAllowTimeTrigger As Boolean = False) Implements IOrderSupport.AddOrderTypeSupport
         Dim oSupport As COrderSupportInfo
         If mcolOrderSupportInfo.ContainsKey(nSymbolType) Then
             oSupport = mcolOrderSupportInfo(nSymbolType)
@@ -263,9 +279,9 @@ Public Class COrderSupport
     ''' are always accepted. Otherwise only the stop names listed below qualify.
     ''' </summary>
     Private Function IsOptionTypeCondition(ByVal nSymbolType As enuSymbolType, ByVal oCondition As ITradeCondition) As Boolean Implements IOrderSupport.IsOptionTypeCondition
-        If nSymbolType <> enuSymbolType.EquityOption Then Return True
+        If nSymbolType <> enuSymbolType.enuSymbolTypeOption Then Return True
         If oCondition.Stop Is Nothing Then Return True
-        If oCondition.VirtualType = ITradeCondition.enuVirtualType.VirtualOption Then Return True
+        If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuIndicator Then Return True
 
         ' Stop names are compared without regard to case. Any name not listed here returns False.
         If StrComp(oCondition.StopInfo.sName, "Position Fixed Loss Stop", CompareMethod.Text) = 0 Then Return True
@@ -348,7 +364,7 @@ Public Class COrderSupport
         End Get
     End Property
 
-    Private ReadOnly Property NumSupportedOrderTypes(ByVal nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.Item
+    Private ReadOnly Property NumSupportedOrderTypes(ByVal nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.NumSupportedOrderTypes
         Get
             If mcolOrderSupportInfo.ContainsKey(nSymbolType) Then
                 Dim oSupport As COrderSupportInfo = mcolOrderSupportInfo(nSymbolType)

@@ -1,7 +1,13 @@
 Imports System.Runtime.InteropServices
 Imports ZenveLor
-Imports ZenveLor.IOrder
-Imports ZenveLor.ITradeCondition
+Imports enuOrderAction = ZenveLor.IOrder.enuOrderAction
+Imports enuOrderType = ZenveLor.IOrder.enuOrderType
+Imports enuTimeInForce = ZenveLor.IOrder.enuTimeInForce
+Imports enuOrderClass = ZenveLor.IOrder.enuOrderClass
+Imports enuOrderEvent = ZenveLor.IOrder.enuOrderEvent
+Imports enuOffsetDirection = ZenveLor.IOrder.enuOffsetDirection
+Imports enuOffsetUnit = ZenveLor.IOrder.enuOffsetUnit
+Imports enuConditionType = ZenveLor.ITradeCondition.enuConditionType
 ''' <summary>
 ''' Shared helpers only; the private constructor prevents instances.
 ''' </summary>
@@ -21,12 +27,12 @@ Public Class COrderUtils
 
 
 			' BarOnOpen counts as a market type.
-			IsMarketOrder = nOrderType = enuOrderType.Market Or _
-																	nOrderType = enuOrderType.MarketOnOpen Or _
-																	nOrderType = enuOrderType.MarketOnClose Or _
-																	nOrderType = enuOrderType.MarketzTrailing Or _
-																	nOrderType = enuOrderType.MarketzTimeToOrder Or _
-																	nOrderType = enuOrderType.BarOnOpen
+			IsMarketOrder = nOrderType = enuOrderType.enuMarket Or _
+																	nOrderType = enuOrderType.enuMarketOpen Or _
+																	nOrderType = enuOrderType.enuMarketClose Or _
+																	nOrderType = enuOrderType.enuMarketTrail Or _
+																	nOrderType = enuOrderType.enuMarketTTO Or _
+																	nOrderType = enuOrderType.enuBarOpen
 
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sKey)
@@ -51,12 +57,12 @@ Public Class COrderUtils
 			' StopLimit is a limit type as well as a stop type, and every discretionary and
 			' reserve type is a limit type too. Code that tests both kinds has to decide which
 			' answer wins for StopLimit.
-			IsLimitOrder = nOrderType = enuOrderType.Limit Or _
-																	nOrderType = enuOrderType.LimitOnClose Or _
-																	nOrderType = enuOrderType.LimitOnOpen Or _
-																	nOrderType = enuOrderType.LimitzTrailing Or _
-																	nOrderType = enuOrderType.LimitzTimeToOrder Or _
-																	nOrderType = enuOrderType.StopLimit OrElse _
+			IsLimitOrder = nOrderType = enuOrderType.enuLimit Or _
+																	nOrderType = enuOrderType.enuLimitClose Or _
+																	nOrderType = enuOrderType.enuLimitOpen Or _
+																	nOrderType = enuOrderType.enuLimitTrail Or _
+																	nOrderType = enuOrderType.enuLimitTTO Or _
+																	nOrderType = enuOrderType.enuStopLimit OrElse _
 																	IsDiscretionaryOrder(nOrderType) OrElse _
 																	IsReserveOrder(nOrderType)
 
@@ -79,9 +85,9 @@ Public Class COrderUtils
 
 			Select Case nOrderType
 				' StopTimeToOrder is also a stop type.
-				Case enuOrderType.LimitzTimeToOrder, enuOrderType.MarketzTimeToOrder, enuOrderType.StopTimeToOrder
+				Case enuOrderType.enuLimitTTO, enuOrderType.enuMarketTTO, enuOrderType.enuStopTTO
 					IsTTOOrder = True
-				Case enuOrderType.ReservezTimeToOrder, enuOrderType.TimeToOrder
+				Case enuOrderType.enuReserveTTO, enuOrderType.enuTTOOrder
 					IsTTOOrder = True
 				Case Else
 					IsTTOOrder = False
@@ -103,9 +109,9 @@ Public Class COrderUtils
 
 		Try
 
-			IsStopOrder = nOrderType = enuOrderType.StopMarket Or _
-																	nOrderType = enuOrderType.StopLimit Or _
-																	nOrderType = enuOrderType.StopTimeToOrder
+			IsStopOrder = nOrderType = enuOrderType.enuStopMarket Or _
+																	nOrderType = enuOrderType.enuStopLimit Or _
+																	nOrderType = enuOrderType.enuStopTTO
 
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sKey)
@@ -125,7 +131,7 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderType
-				Case enuOrderType.Discretionary, enuOrderType.DiscretionaryReserve
+				Case enuOrderType.enuDiscretionary, enuOrderType.enuReserveDisc
 					Return True
 				Case Else
 					Return False
@@ -147,9 +153,9 @@ Public Class COrderUtils
 
 		Try
 
-			IsReserveOrder = nOrderType = enuOrderType.Reserve Or _
-																	nOrderType = enuOrderType.DiscretionaryReserve Or _
-																	nOrderType = enuOrderType.ReservezTimeToOrder
+			IsReserveOrder = nOrderType = enuOrderType.enuReserve Or _
+																	nOrderType = enuOrderType.enuReserveDisc Or _
+																	nOrderType = enuOrderType.enuReserveTTO
 
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sKey)
@@ -170,7 +176,7 @@ Public Class COrderUtils
 
 			' Only TrailingStop counts; StopTrailing, LimitzTrailing and MarketzTrailing return
 			' False.
-			IsTrailingOrder = nOrderType = enuOrderType.TrailingStop
+			IsTrailingOrder = nOrderType = enuOrderType.enuTrailingStop
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sKey)
 
@@ -189,9 +195,9 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderType
-				Case enuOrderType.Limit
+				Case enuOrderType.enuLimit
 					Return True
-				Case enuOrderType.Market
+				Case enuOrderType.enuMarket
 					Return True
 				Case Else
 					Return False
@@ -216,7 +222,7 @@ Public Class COrderUtils
 			Select Case nOrderType
 				' These five types are the ones ReplaceOrder has delta cases for; keep the two
 				' lists in step.
-				Case enuOrderType.Limit, enuOrderType.LimitOnOpen, enuOrderType.StopMarket, enuOrderType.TrailingStop, enuOrderType.StopLimit
+				Case enuOrderType.enuLimit, enuOrderType.enuLimitOpen, enuOrderType.enuStopMarket, enuOrderType.enuTrailingStop, enuOrderType.enuStopLimit
 					Return True
 				Case Else
 					Return False
@@ -239,7 +245,7 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderType
-				Case enuOrderType.Limit, enuOrderType.StopMarket
+				Case enuOrderType.enuLimit, enuOrderType.enuStopMarket
 					Return True
 				Case Else
 					Return False
@@ -265,15 +271,15 @@ Public Class COrderUtils
 
 		Try
 
-			If oCondition.ConditionType = enuConditionType.MultiLeg Then
+			If oCondition.ConditionType = enuConditionType.enuOrder Then
 				For Each oTPOrder As ITradePlanOrder In oCondition.Orders
 					If IsStopOrder(oTPOrder.OrderType) Then
-						If oTPOrder.StopOffsetUnit = enuOffsetUnit.VirtualLevel Then
+						If oTPOrder.StopOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel Then
 							Return True
 						End If
 					End If
 					If IsLimitOrder(oTPOrder.OrderType) Then
-						If oTPOrder.LimitOffsetUnit = enuOffsetUnit.VirtualLevel Then
+						If oTPOrder.LimitOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel Then
 							Return True
 						End If
 					End If
@@ -296,11 +302,11 @@ Public Class COrderUtils
 
 		Try
 
-			If oCondition.ConditionType = enuConditionType.MultiLeg Then
+			If oCondition.ConditionType = enuConditionType.enuOrder Then
 				For Each oTPOrder As ITradePlanOrder In oCondition.Orders
 					If oTPOrder.LegID = nLegID Then
 						If IsStopOrder(oTPOrder.OrderType) Then
-							If oTPOrder.StopOffsetUnit = enuOffsetUnit.VirtualLevel Then
+							If oTPOrder.StopOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel Then
 								' bStopLoss picks the side: True matches only a stop VirtualLevel
 								' and False only a limit one, so a StopLimit leg can match either.
 								If bStopLoss Then
@@ -309,7 +315,7 @@ Public Class COrderUtils
 							End If
 						End If
 						If IsLimitOrder(oTPOrder.OrderType) Then
-							If oTPOrder.LimitOffsetUnit = enuOffsetUnit.VirtualLevel Then
+							If oTPOrder.LimitOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel Then
 								If Not bStopLoss Then
 									Return True
 								End If
@@ -340,9 +346,9 @@ Public Class COrderUtils
 			' The stop test comes first, so a StopLimit is judged by its StopOffsetUnit alone.
 			' Types that are neither stop nor limit return False.
 			If IsStopOrder(oTPOrder.OrderType) Then
-				Return (oTPOrder.StopOffsetUnit = enuOffsetUnit.VirtualLevel)
+				Return (oTPOrder.StopOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel)
 			ElseIf IsLimitOrder(oTPOrder.OrderType) Then
-				Return (oTPOrder.LimitOffsetUnit = enuOffsetUnit.VirtualLevel)
+				Return (oTPOrder.LimitOffsetUnit = enuOffsetUnit.enuOffsetVirtualLevel)
 			End If
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sKey)
@@ -362,19 +368,19 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderClass
-				Case enuOrderClass.Security
+				Case enuOrderClass.enuStockFuture
 					' These strings and the event names below are returned as written, without
 					' going through TL.
 					Return "SYM"
-				Case enuOrderClass.Call
+				Case enuOrderClass.enuCall
 					Return "CALL"
-				Case enuOrderClass.Put
+				Case enuOrderClass.enuPut
 					Return "PUT"
-				Case enuOrderClass.Spread
+				Case enuOrderClass.enuSpread
 					Return "SPREAD"
-				Case enuOrderClass.SpreadLegA
+				Case enuOrderClass.enuSpreadA
 					Return "SPREAD A"
-				Case enuOrderClass.SpreadLegB
+				Case enuOrderClass.enuSpreadB
 					Return "SPREAD B"
 				Case Else
 					Return "UNK"
@@ -397,15 +403,15 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderAction
-				Case enuOrderAction.Buy
+				Case enuOrderAction.enuBuy
 					Return TL("Buy")
-				Case enuOrderAction.Buy_To_Cover
+				Case enuOrderAction.enuCover
 					Return TL("Cover")
-				Case enuOrderAction.Sell
+				Case enuOrderAction.enuSell
 					Return TL("Sell")
-				Case enuOrderAction.Sell_Short
+				Case enuOrderAction.enuSellShort
 					Return TL("Short")
-				Case enuOrderAction.None
+				Case enuOrderAction.enuNoAction
 					Return TL("-")
 				Case Else
 					Return ""
@@ -428,69 +434,69 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderType
-				Case enuOrderType.AllOrNone
+				Case enuOrderType.enuAON
 					Return TL("All or Nothing")
-				Case enuOrderType.BarOnOpen
+				Case enuOrderType.enuBarOpen
 					Return TL("Bar on Open")
-				Case enuOrderType.ConditionalLimit
+				Case enuOrderType.enuCondOrdLimit
 					Return TL("Conditional Limit")
-				Case enuOrderType.ConditionalMarket
+				Case enuOrderType.enuCondOrdMarket
 					Return TL("Conditional Market")
-				Case enuOrderType.Discretionary
+				Case enuOrderType.enuDiscretionary
 					Return TL("Descretionary")
-				Case enuOrderType.Hidden
+				Case enuOrderType.enuHidden
 					Return TL("Hidden")
-				Case enuOrderType.Limit
+				Case enuOrderType.enuLimit
 					Return TL("Limit")
-				Case enuOrderType.LimitOnClose
+				Case enuOrderType.enuLimitClose
 					Return TL("Limit on Close")
-				Case enuOrderType.LimitOnOpen
+				Case enuOrderType.enuLimitOpen
 					Return TL("Limit on Open")
-				Case enuOrderType.LimitzTrailing
+				Case enuOrderType.enuLimitTrail
 					Return TL("Limit Trail")
-				Case enuOrderType.LimitzTimeToOrder
+				Case enuOrderType.enuLimitTTO
 					Return TL("Limit TTO")
-				Case enuOrderType.Market
+				Case enuOrderType.enuMarket
 					Return TL("Market")
-				Case enuOrderType.MarketOnClose
+				Case enuOrderType.enuMarketClose
 					Return TL("Market on Close")
-				Case enuOrderType.MarketOnOpen
+				Case enuOrderType.enuMarketOpen
 					Return TL("Market on Open")
-				Case enuOrderType.MarketzTrailing
+				Case enuOrderType.enuMarketTrail
 					Return TL("Market Trail")
-				Case enuOrderType.MarketzTimeToOrder
+				Case enuOrderType.enuMarketTTO
 					Return TL("Market TTO")
-				Case enuOrderType.None
+				Case enuOrderType.enuNoOrder
 					Return TL("No Order")
-				Case enuOrderType.Normal
+				Case enuOrderType.enuNormal
 					Return TL("Normal")
-				Case enuOrderType.Now
+				Case enuOrderType.enuNOW
 					Return TL("NOW")
-				Case enuOrderType.Partial
+				Case enuOrderType.enuPartial
 					Return TL("Partial")
-				Case enuOrderType.PNP
+				Case enuOrderType.enuPNP
 					Return TL("PNP")
-				Case enuOrderType.Reserve
+				Case enuOrderType.enuReserve
 					Return TL("Reserve")
-				Case enuOrderType.DiscretionaryReserve
+				Case enuOrderType.enuReserveDisc
 					Return TL("Disc. Reserve")
-				Case enuOrderType.ReservePeg
+				Case enuOrderType.enuReservePEG
 					Return TL("Reserve PEG")
-				Case enuOrderType.ReservezTimeToOrder
+				Case enuOrderType.enuReserveTTO
 					Return TL("Reserve TTO")
-				Case enuOrderType.StopLimit
+				Case enuOrderType.enuStopLimit
 					Return TL("Stop Limit")
-				Case enuOrderType.StopMarket
+				Case enuOrderType.enuStopMarket
 					Return TL("Stop Market")
-				Case enuOrderType.StopTrailing
+				Case enuOrderType.enuStopTrail
 					Return TL("Stop Trailing")
-				Case enuOrderType.StopTimeToOrder
+				Case enuOrderType.enuStopTTO
 					Return TL("Stop TTO")
-				Case enuOrderType.Thru
+				Case enuOrderType.enuThru
 					Return TL("Thru")
-				Case enuOrderType.TrailingStop
+				Case enuOrderType.enuTrailingStop
 					Return TL("Trailing Stop")
-				Case enuOrderType.TimeToOrder
+				Case enuOrderType.enuTTOOrder
 					Return TL("TTO")
 				Case Else
 					Return ""
@@ -513,19 +519,19 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderTIF
-				Case enuTimeInForce.Day
+				Case enuTimeInForce.enuDay
 					Return TL("Day")
-				Case enuTimeInForce.DayNightBreak
+				Case enuTimeInForce.enuDayNB
 					Return TL("Day NB")
-				Case enuTimeInForce.DayPlus
+				Case enuTimeInForce.enuDayPlus
 					Return TL("Day+")
-				Case enuTimeInForce.GTC
+				Case enuTimeInForce.enuGTC
 					Return TL("GTC")
-				Case enuTimeInForce.IOC
+				Case enuTimeInForce.enuIOC
 					Return TL("IOC")
-				Case enuTimeInForce.OPG
+				Case enuTimeInForce.enuOPG
 					Return TL("OPG")
-				Case enuTimeInForce.None
+				Case enuTimeInForce.enuNone
 					Return TL("None")
 				Case Else
 					Return ""
@@ -548,71 +554,71 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderType
-				Case enuOrderType.AllOrNone
+				Case enuOrderType.enuAON
 					Return TL("AN")
-				Case enuOrderType.BarOnOpen
+				Case enuOrderType.enuBarOpen
 					Return TL("BO")
-				Case enuOrderType.ConditionalLimit
+				Case enuOrderType.enuCondOrdLimit
 					Return TL("CL")
-				Case enuOrderType.ConditionalMarket
+				Case enuOrderType.enuCondOrdMarket
 					Return TL("CM")
-				Case enuOrderType.Discretionary
+				Case enuOrderType.enuDiscretionary
 					Return TL("DS")
-				Case enuOrderType.Hidden
+				Case enuOrderType.enuHidden
 					Return TL("HD")
-				Case enuOrderType.Limit
+				Case enuOrderType.enuLimit
 					Return TL("LI")
-				Case enuOrderType.LimitOnClose
+				Case enuOrderType.enuLimitClose
 					Return TL("LC")
-				Case enuOrderType.LimitOnOpen
+				Case enuOrderType.enuLimitOpen
 					Return TL("LO")
-				Case enuOrderType.LimitzTrailing
+				Case enuOrderType.enuLimitTrail
 					Return TL("LR")
-				Case enuOrderType.LimitzTimeToOrder
+				Case enuOrderType.enuLimitTTO
 					Return TL("LT")
-				Case enuOrderType.Market
+				Case enuOrderType.enuMarket
 					Return TL("MA")
-				Case enuOrderType.MarketOnClose
+				Case enuOrderType.enuMarketClose
 					Return TL("MC")
-				Case enuOrderType.MarketOnOpen
+				Case enuOrderType.enuMarketOpen
 					Return TL("MO")
-				Case enuOrderType.MarketzTrailing
+				Case enuOrderType.enuMarketTrail
 					Return TL("MR")
-				Case enuOrderType.MarketzTimeToOrder
+				Case enuOrderType.enuMarketTTO
 					Return TL("MT")
-				Case enuOrderType.Normal
+				Case enuOrderType.enuNormal
 					Return TL("NM")
-				Case enuOrderType.Now
+				Case enuOrderType.enuNOW
 					Return TL("NW")
-				Case enuOrderType.Partial
+				Case enuOrderType.enuPartial
 					Return TL("PT")
-				Case enuOrderType.PNP
+				Case enuOrderType.enuPNP
 					Return TL("PN")
-				Case enuOrderType.Reserve
+				Case enuOrderType.enuReserve
 					Return TL("RV")
-				Case enuOrderType.DiscretionaryReserve
+				Case enuOrderType.enuReserveDisc
 					Return TL("RD")
-				Case enuOrderType.ReservePeg
+				Case enuOrderType.enuReservePEG
 					Return TL("RP")
-				Case enuOrderType.ReservezTimeToOrder
+				Case enuOrderType.enuReserveTTO
 					Return TL("RT")
-				Case enuOrderType.StopLimit
+				Case enuOrderType.enuStopLimit
 					' StopLimit shares "LI" with Limit, so an abbreviation does not identify the
 					' order type on its own.
 					Return TL("LI")
-				Case enuOrderType.StopMarket
+				Case enuOrderType.enuStopMarket
 					Return TL("SM")
-				Case enuOrderType.StopTrailing
+				Case enuOrderType.enuStopTrail
 					Return TL("SR")
-				Case enuOrderType.StopTimeToOrder
+				Case enuOrderType.enuStopTTO
 					Return TL("ST")
-				Case enuOrderType.Thru
+				Case enuOrderType.enuThru
 					Return TL("TH")
-				Case enuOrderType.TrailingStop
+				Case enuOrderType.enuTrailingStop
 					Return TL("TS")
-				Case enuOrderType.TimeToOrder
+				Case enuOrderType.enuTTOOrder
 					Return TL("TT")
-				Case enuOrderType.None
+				Case enuOrderType.enuNoOrder
 					' None goes through TL with an empty string, while unknown values return ""
 					' directly.
 					Return TL("")
@@ -637,39 +643,39 @@ Public Class COrderUtils
 		Try
 
 			Select Case nOrderEvent
-				Case enuOrderEvent.Acknowledged
+				Case enuOrderEvent.enuOrderAcknowleged
 					Return "Acknowledged"
-				Case enuOrderEvent.Canceled
+				Case enuOrderEvent.enuOrderCanceled
 					Return "Canceled"
-				Case enuOrderEvent.CancelRejected
+				Case enuOrderEvent.enuOrderCancelRejected
 					Return "Cancel Rejected"
-				Case enuOrderEvent.Enter
+				Case enuOrderEvent.enuOrderEnter
 					Return "Enter"
-				Case enuOrderEvent.Executed
+				Case enuOrderEvent.enuOrderExecuted
 					Return "Executed"
-				Case enuOrderEvent.Executing
+				Case enuOrderEvent.enuOrderExecuting
 					Return "Executing"
-				Case enuOrderEvent.Live
+				Case enuOrderEvent.enuOrderLive
 					Return "Live"
-				Case enuOrderEvent.NotSubmitted
+				Case enuOrderEvent.enuOrderNotSubmitted
 					Return "Not Submitted"
-				Case enuOrderEvent.PendingCancel
+				Case enuOrderEvent.enuOrderPendingCancel
 					Return "Pending Cancel"
-				Case enuOrderEvent.PriceUpdate
+				Case enuOrderEvent.enuOrderPriceUpdate
 					Return "Price Update"
-				Case enuOrderEvent.Rejected
+				Case enuOrderEvent.enuOrderRejected
 					Return "Rejected"
-				Case enuOrderEvent.Removed
+				Case enuOrderEvent.enuOrderRemoved
 					Return "Removed"
-				Case enuOrderEvent.ReplacePlaced
+				Case enuOrderEvent.enuOrderReplacePlaced
 					Return "Replace Placed"
-				Case enuOrderEvent.ReplaceRejected
+				Case enuOrderEvent.enuOrderReplaceRejected
 					Return "Replace Rejected"
-				Case enuOrderEvent.Stopped
+				Case enuOrderEvent.enuOrderStopped
 					Return "Stopped"
-				Case enuOrderEvent.Submitted
+				Case enuOrderEvent.enuOrderSubmitted
 					Return "Submitted"
-				Case enuOrderEvent.Expired
+				Case enuOrderEvent.enuOrderExpired
 					Return "Expired"
 				Case Else
 					Return ""
@@ -692,31 +698,31 @@ Public Class COrderUtils
 		Try
 
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast
+				Case enuOffsetDirection.enuAboveClose
 					Return TL("Above Last")
-				Case enuOffsetDirection.AboveHigh
+				Case enuOffsetDirection.enuAboveHigh
 					Return TL("Above High")
-				Case enuOffsetDirection.BelowLast
+				Case enuOffsetDirection.enuBelowClose
 					Return TL("Below Last")
-				Case enuOffsetDirection.BelowLow
+				Case enuOffsetDirection.enuBelowLow
 					Return TL("Below Low")
-				Case enuOffsetDirection.AbovePriorFill
+				Case enuOffsetDirection.enuAbovePriorFill
 					Return TL("Above Prior Fill")
-				Case enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuBelowPriorFill
 					Return TL("Below Prior Fill")
-				Case enuOffsetDirection.AbovePriorClose
+				Case enuOffsetDirection.enuAboveClosePrior
 					Return TL("Above Close Prior Bar")
-				Case enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveHighPrior
 					Return TL("Above High Prior Bar")
-				Case enuOffsetDirection.BelowPriorClose
+				Case enuOffsetDirection.enuBelowClosePrior
 					Return TL("Below Close Prior Bar")
-				Case enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowLowPrior
 					Return TL("Below Low Prior Bar")
-				Case enuOffsetDirection.BelowOpen
+				Case enuOffsetDirection.enuBelowOpen
 					Return TL("Below Open")
-				Case enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuAboveOpen
 					Return TL("Above Open")
-				Case enuOffsetDirection.BidAskSpread
+				Case enuOffsetDirection.enuBidAskSpread
 					Return TL("Bid-Ask Spread")
 				Case Else
 					Return ""
@@ -739,17 +745,17 @@ Public Class COrderUtils
 		Try
 
 			Select Case nUnit
-				Case enuOffsetUnit.ActualValue
+				Case enuOffsetUnit.enuOffsetUnitNone
 					Return TL("Actual Value")
-				Case enuOffsetUnit.AverageTrueRange
+				Case enuOffsetUnit.enuOffsetUnitATR
 					Return TL("ATRs")
-				Case enuOffsetUnit.Percent
+				Case enuOffsetUnit.enuOffsetUnitPercent
 					Return TL("Percent")
-				Case enuOffsetUnit.Points
+				Case enuOffsetUnit.enuOffsetUnitPoints
 					Return TL("Points")
-				Case enuOffsetUnit.PIPs
+				Case enuOffsetUnit.enuOffsetUnitPip
 					Return TL("PIPs")
-				Case enuOffsetUnit.VirtualLevel
+				Case enuOffsetUnit.enuOffsetVirtualLevel
 					Return TL("Virtual Level")
 				Case Else
 					Return ""
@@ -859,7 +865,7 @@ Public Class COrderUtils
 			Dim dDelta As Double
 
 			'have we already replaced this order?
-			If oTradePlanOrder.OrderEvent = enuOrderEvent.ReplacePlaced Then
+			If oTradePlanOrder.OrderEvent = enuOrderEvent.enuOrderReplacePlaced Then
 				Return False
 			ElseIf oTradePlanOrder.OrderSubmitted = False Or oTradePlanOrder.OrderFilled Then
 				Return False
@@ -878,18 +884,18 @@ Public Class COrderUtils
 			' case here leaves dDelta at 0 and returns False.
 			Select Case oTradePlanOrder.OrderType
 
-				Case enuOrderType.StopMarket
+				Case enuOrderType.enuStopMarket
 					' The gap is rounded to whole ticks before the comparison, so a move under
 					' half a tick counts as none. Example with tick 0.25 and submitted 100.00: a
 					' new price of 100.10 is 0.4 ticks, which rounds to 0, so no replace. A new
 					' price of 100.20 is 0.8 ticks, which rounds to 1 tick (0.25), so the order is
 					' replaced.
 					dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedPrice - oOrderDetails.dStopPrice), dTickSize)
-				Case enuOrderType.Limit
+				Case enuOrderType.enuLimit
 					dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedPrice - oOrderDetails.dLimitPrice), dTickSize)
-				Case enuOrderType.LimitOnOpen
+				Case enuOrderType.enuLimitOpen
 					dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedPrice - oOrderDetails.dLimitPrice), dTickSize)
-				Case enuOrderType.StopLimit
+				Case enuOrderType.enuStopLimit
 					dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedPrice - oOrderDetails.dLimitPrice), dTickSize)
 					' For StopLimit the limit is checked first. Only when it moved less than a
 					' tick is the stop compared, so a one-tick move on either price triggers a
@@ -897,7 +903,7 @@ Public Class COrderUtils
 					If CompareDoubles(dDelta, dTickSize) < 0 Then
 						dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedStopPrice - oOrderDetails.dStopPrice), dTickSize)
 					End If
-				Case enuOrderType.TrailingStop
+				Case enuOrderType.enuTrailingStop
 					' A trailing stop is compared by distance: dTrailOffset is the trail distance
 					' from GetOrderLevels, matched against SubmittedStopPrice.
 					dDelta = RoundPrice(Math.Abs(oTradePlanOrder.SubmittedStopPrice - oOrderDetails.dTrailOffset), dTickSize)
@@ -943,7 +949,7 @@ Public Class COrderUtils
 				' because IsLimitOrder and IsStopOrder are both True for it; bStopPrice then picks
 				' the stop side or the limit side. Types that match no case are left as they are.
 				Select Case True
-					Case .OrderType = enuOrderType.StopLimit
+					Case .OrderType = enuOrderType.enuStopLimit
 						If bStopPrice Then
 							.StopOffset = CalculateOffset(oDP, nRec, _
 																						.StopOffsetDirection, _
@@ -1024,21 +1030,21 @@ Public Class COrderUtils
 
 			' BidAskSpread has no case here, so its basis stays 0.
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast, enuOffsetDirection.BelowLast
+				Case enuOffsetDirection.enuAboveClose, enuOffsetDirection.enuBelowClose
 					dBasis = oDP.Close(nRec)
-				Case enuOffsetDirection.AboveHigh
+				Case enuOffsetDirection.enuAboveHigh
 					dBasis = oDP.High(nRec)
-				Case enuOffsetDirection.BelowLow
+				Case enuOffsetDirection.enuBelowLow
 					dBasis = oDP.Low(nRec)
-				Case enuOffsetDirection.AbovePriorFill, enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuAbovePriorFill, enuOffsetDirection.enuBelowPriorFill
 					dBasis = dEntry
-				Case enuOffsetDirection.AbovePriorClose, enuOffsetDirection.BelowPriorClose
+				Case enuOffsetDirection.enuAboveClosePrior, enuOffsetDirection.enuBelowClosePrior
 					dBasis = oDP.Close(nRec - 1)
-				Case enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveHighPrior
 					dBasis = oDP.High(nRec - 1)
-				Case enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowLowPrior
 					dBasis = oDP.Low(nRec - 1)
-				Case enuOffsetDirection.BelowOpen, enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuBelowOpen, enuOffsetDirection.enuAboveOpen
 					dBasis = oDP.Open(nRec)
 			End Select
 
@@ -1050,19 +1056,19 @@ Public Class COrderUtils
 			' Example with AboveLast, close 50.00 and level 51.25: Points gives 1.25, and Percent
 			' gives (1.25 / 50) * 100 = 2.5.
 			Select Case nUnit
-				Case enuOffsetUnit.AverageTrueRange
+				Case enuOffsetUnit.enuOffsetUnitATR
 					' The ATR comes from the bar before nRec, the same bar GetPriceFromOffset
 					' uses.
 					dOffset = CalculateATROffset(nDirection, oDP.ATREx(nRec - 1, nATRPeriods), dLevel, dBasis)
-				Case enuOffsetUnit.Percent
+				Case enuOffsetUnit.enuOffsetUnitPercent
 					dOffset = CalculatePercentOffset(nDirection, dLevel, dBasis)
-				Case enuOffsetUnit.Points
+				Case enuOffsetUnit.enuOffsetUnitPoints
 					dOffset = CalculatePointsOffset(nDirection, dLevel, dBasis)
-				Case enuOffsetUnit.PIPs
+				Case enuOffsetUnit.enuOffsetUnitPip
 					dOffset = CalculatePIPOffset(nDirection, oDP.ProfitData.Pip, dLevel, dBasis)
 				' For ActualValue and VirtualLevel the stored offset is the level itself;
 				' direction and basis are ignored.
-				Case enuOffsetUnit.ActualValue, enuOffsetUnit.VirtualLevel
+				Case enuOffsetUnit.enuOffsetUnitNone, enuOffsetUnit.enuOffsetVirtualLevel
 					dOffset = dLevel
 			End Select
 
@@ -1097,17 +1103,17 @@ Public Class COrderUtils
 		Try
 
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast, enuOffsetDirection.AbovePriorClose, enuOffsetDirection.AboveHigh, enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveClose, enuOffsetDirection.enuAboveClosePrior, enuOffsetDirection.enuAboveHigh, enuOffsetDirection.enuAboveHighPrior
 					Return (dLevel - dBasis) / dATR
-				Case enuOffsetDirection.BelowLast, enuOffsetDirection.BelowPriorClose, enuOffsetDirection.BelowLow, enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowClose, enuOffsetDirection.enuBelowClosePrior, enuOffsetDirection.enuBelowLow, enuOffsetDirection.enuBelowLowPrior
 					Return (dBasis - dLevel) / dATR
-				Case enuOffsetDirection.AbovePriorFill
+				Case enuOffsetDirection.enuAbovePriorFill
 					Return (dLevel - dBasis) / dATR
-				Case enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuBelowPriorFill
 					Return (dBasis - dLevel) / dATR
-				Case enuOffsetDirection.BelowOpen
+				Case enuOffsetDirection.enuBelowOpen
 					Return (dBasis - dLevel) / dATR
-				Case enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuAboveOpen
 					Return (dLevel - dBasis) / dATR
 			End Select
 
@@ -1132,17 +1138,17 @@ Public Class COrderUtils
 		Try
 
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast, enuOffsetDirection.AbovePriorClose, enuOffsetDirection.AboveHigh, enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveClose, enuOffsetDirection.enuAboveClosePrior, enuOffsetDirection.enuAboveHigh, enuOffsetDirection.enuAboveHighPrior
 					Return ((dLevel - dBasis) / dBasis) * 100.0#
-				Case enuOffsetDirection.BelowLast, enuOffsetDirection.BelowPriorClose, enuOffsetDirection.BelowLow, enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowClose, enuOffsetDirection.enuBelowClosePrior, enuOffsetDirection.enuBelowLow, enuOffsetDirection.enuBelowLowPrior
 					Return ((dBasis - dLevel) / dBasis) * 100.0#
-				Case enuOffsetDirection.AbovePriorFill
+				Case enuOffsetDirection.enuAbovePriorFill
 					Return ((dLevel - dBasis) / dBasis) * 100.0#
-				Case enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuBelowPriorFill
 					Return ((dBasis - dLevel) / dBasis) * 100.0#
-				Case enuOffsetDirection.BelowOpen
+				Case enuOffsetDirection.enuBelowOpen
 					Return ((dBasis - dLevel) / dBasis) * 100.0#
-				Case enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuAboveOpen
 					Return ((dLevel - dBasis) / dBasis) * 100.0#
 			End Select
 
@@ -1167,17 +1173,17 @@ Public Class COrderUtils
 		Try
 
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast, enuOffsetDirection.AbovePriorClose, enuOffsetDirection.AboveHigh, enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveClose, enuOffsetDirection.enuAboveClosePrior, enuOffsetDirection.enuAboveHigh, enuOffsetDirection.enuAboveHighPrior
 					Return (dLevel - dBasis)
-				Case enuOffsetDirection.BelowLast, enuOffsetDirection.BelowPriorClose, enuOffsetDirection.BelowLow, enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowClose, enuOffsetDirection.enuBelowClosePrior, enuOffsetDirection.enuBelowLow, enuOffsetDirection.enuBelowLowPrior
 					Return (dBasis - dLevel)
-				Case enuOffsetDirection.AbovePriorFill
+				Case enuOffsetDirection.enuAbovePriorFill
 					Return (dLevel - dBasis)
-				Case enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuBelowPriorFill
 					Return (dBasis - dLevel)
-				Case enuOffsetDirection.BelowOpen
+				Case enuOffsetDirection.enuBelowOpen
 					Return (dBasis - dLevel)
-				Case enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuAboveOpen
 					Return (dLevel - dBasis)
 			End Select
 
@@ -1202,17 +1208,17 @@ Public Class COrderUtils
 		Try
 
 			Select Case nDirection
-				Case enuOffsetDirection.AboveLast, enuOffsetDirection.AbovePriorClose, enuOffsetDirection.AboveHigh, enuOffsetDirection.AbovePriorHigh
+				Case enuOffsetDirection.enuAboveClose, enuOffsetDirection.enuAboveClosePrior, enuOffsetDirection.enuAboveHigh, enuOffsetDirection.enuAboveHighPrior
 					Return (dLevel - dBasis) / dPIP
-				Case enuOffsetDirection.BelowLast, enuOffsetDirection.BelowPriorClose, enuOffsetDirection.BelowLow, enuOffsetDirection.BelowPriorLow
+				Case enuOffsetDirection.enuBelowClose, enuOffsetDirection.enuBelowClosePrior, enuOffsetDirection.enuBelowLow, enuOffsetDirection.enuBelowLowPrior
 					Return (dBasis - dLevel) / dPIP
-				Case enuOffsetDirection.AbovePriorFill
+				Case enuOffsetDirection.enuAbovePriorFill
 					Return (dLevel - dBasis) / dPIP
-				Case enuOffsetDirection.BelowPriorFill
+				Case enuOffsetDirection.enuBelowPriorFill
 					Return (dBasis - dLevel) / dPIP
-				Case enuOffsetDirection.BelowOpen
+				Case enuOffsetDirection.enuBelowOpen
 					Return (dBasis - dLevel) / dPIP
-				Case enuOffsetDirection.AboveOpen
+				Case enuOffsetDirection.enuAboveOpen
 					Return (dLevel - dBasis) / dPIP
 			End Select
 
@@ -1268,14 +1274,14 @@ Public Class COrderUtils
 
 			If Not (oOTRTData Is Nothing) Then
 
-				dOpenPrice = oOTRTData.GetRTFieldDouble(enuField.Open)
-				dHighPrice = oOTRTData.GetRTFieldDouble(enuField.High)
-				dLowPrice = oOTRTData.GetRTFieldDouble(enuField.Low)
+				dOpenPrice = oOTRTData.GetRTFieldDouble(enuField.enuFieldOpen)
+				dHighPrice = oOTRTData.GetRTFieldDouble(enuField.enuFieldHigh)
+				dLowPrice = oOTRTData.GetRTFieldDouble(enuField.enuFieldLow)
 
 				If bBuyOrCover Then
-					dClosePrice = oOTRTData.GetRTFieldDouble(enuField.Ask)
+					dClosePrice = oOTRTData.GetRTFieldDouble(enuField.enuFieldAsk)
 				Else
-					dClosePrice = oOTRTData.GetRTFieldDouble(enuField.Bid)
+					dClosePrice = oOTRTData.GetRTFieldDouble(enuField.enuFieldBid)
 				End If
 
 			End If
@@ -1340,7 +1346,7 @@ Public Class COrderUtils
 
 				' In BidAskSpread mode, buys and covers price from the ask, and sells and shorts
 				' from the bid.
-				bBuyOrCover = (oTPOrder.OrderAction = enuOrderAction.Buy) Or (oTPOrder.OrderAction = enuOrderAction.Buy_To_Cover)
+				bBuyOrCover = (oTPOrder.OrderAction = enuOrderAction.enuBuy) Or (oTPOrder.OrderAction = enuOrderAction.enuCover)
 
 				If .ATRPeriods <= 0 Then .ATRPeriods = DefaultATRPeriods
 
@@ -1404,52 +1410,52 @@ Public Class COrderUtils
 
 			Select Case nUnit
 
-				Case enuOffsetUnit.AverageTrueRange
+				Case enuOffsetUnit.enuOffsetUnitATR
 					fOffset = dOffset * oDP.ATREx(nCalcRec - 1, nATRPeriods)
-				Case enuOffsetUnit.Percent
+				Case enuOffsetUnit.enuOffsetUnitPercent
 					' Percent is taken of the prior bar's close whatever the direction; for
 					' example, 2.5 with a prior close of 48.00 is 1.20. CalculateOffset divides by
 					' the direction's own basis instead, so a round trip gives back the same level
 					' only when that basis is the prior close.
 					fOffset = (dOffset / 100.0#) * oDP.Close(nCalcRec - 1)
-				Case enuOffsetUnit.Points
+				Case enuOffsetUnit.enuOffsetUnitPoints
 					fOffset = dOffset
-				Case enuOffsetUnit.PIPs
+				Case enuOffsetUnit.enuOffsetUnitPip
 					fOffset = dOffset * oDP.ProfitData.Pip
 				' The offset is returned as the price, and the direction is not applied.
-				Case enuOffsetUnit.ActualValue, enuOffsetUnit.VirtualLevel
+				Case enuOffsetUnit.enuOffsetUnitNone, enuOffsetUnit.enuOffsetVirtualLevel
 					dLevel = dOffset
 
 			End Select
 
-			If (nUnit <> enuOffsetUnit.VirtualLevel) And (nUnit <> enuOffsetUnit.ActualValue) Then
+			If (nUnit <> enuOffsetUnit.enuOffsetVirtualLevel) And (nUnit <> enuOffsetUnit.enuOffsetUnitNone) Then
 				Select Case nDirection
-					Case enuOffsetDirection.AboveLast
+					Case enuOffsetDirection.enuAboveClose
 						dLevel = oDP.Close(nCalcRec) + fOffset
-					Case enuOffsetDirection.AboveHigh
+					Case enuOffsetDirection.enuAboveHigh
 						dLevel = oDP.High(nCalcRec) + fOffset
-					Case enuOffsetDirection.BelowLast
+					Case enuOffsetDirection.enuBelowClose
 						dLevel = oDP.Close(nCalcRec) - fOffset
-					Case enuOffsetDirection.BelowLow
+					Case enuOffsetDirection.enuBelowLow
 						dLevel = oDP.Low(nCalcRec) - fOffset
-					Case enuOffsetDirection.AbovePriorFill
+					Case enuOffsetDirection.enuAbovePriorFill
 						dLevel = dEntry + fOffset
-					Case enuOffsetDirection.BelowPriorFill
+					Case enuOffsetDirection.enuBelowPriorFill
 						dLevel = dEntry - fOffset
-					Case enuOffsetDirection.AbovePriorClose
+					Case enuOffsetDirection.enuAboveClosePrior
 						dLevel = oDP.Close(nCalcRec - 1) + fOffset
-					Case enuOffsetDirection.AbovePriorHigh
+					Case enuOffsetDirection.enuAboveHighPrior
 						dLevel = oDP.High(nCalcRec - 1) + fOffset
-					Case enuOffsetDirection.BelowPriorClose
+					Case enuOffsetDirection.enuBelowClosePrior
 						dLevel = oDP.Close(nCalcRec - 1) - fOffset
-					Case enuOffsetDirection.BelowPriorLow
+					Case enuOffsetDirection.enuBelowLowPrior
 						dLevel = oDP.Low(nCalcRec - 1) - fOffset
-					Case enuOffsetDirection.BelowOpen
+					Case enuOffsetDirection.enuBelowOpen
 						dLevel = oDP.Open(nCalcRec) - fOffset
-					Case enuOffsetDirection.AboveOpen
+					Case enuOffsetDirection.enuAboveOpen
 						dLevel = oDP.Open(nCalcRec) + fOffset
 					' Here BidAskSpread returns the bar close and ignores the offset.
-					Case enuOffsetDirection.BidAskSpread
+					Case enuOffsetDirection.enuBidAskSpread
 						dLevel = oDP.Close(nCalcRec)
 				End Select
 			End If
@@ -1558,66 +1564,66 @@ Public Class COrderUtils
 
 			End If
 
-			If nDirection = enuOffsetDirection.BidAskSpread Then
+			If nDirection = enuOffsetDirection.enuBidAskSpread Then
 
 				' In spread mode Percent is a share of the bid-ask width and Points is absolute.
 				' ATR and PIPs have no case here, so the offset stays 0.
 				Select Case nUnit
-					Case enuOffsetUnit.Percent
+					Case enuOffsetUnit.enuOffsetUnitPercent
 						fOffset = ((dOffset / 100.0#) * Math.Abs(dOptionBid - dOptionAsk))
-					Case enuOffsetUnit.Points
+					Case enuOffsetUnit.enuOffsetUnitPoints
 						fOffset = dOffset
-					Case enuOffsetUnit.ActualValue, enuOffsetUnit.VirtualLevel
+					Case enuOffsetUnit.enuOffsetUnitNone, enuOffsetUnit.enuOffsetVirtualLevel
 						dLevel = dOffset
 				End Select
 
 			Else
 
 				Select Case nUnit
-					Case enuOffsetUnit.AverageTrueRange
+					Case enuOffsetUnit.enuOffsetUnitATR
 						' The ATR always comes from oDP's bars, even when the prices above come
 						' from the option.
 						fOffset = dOffset * oDP.ATREx(nCalcRec - 1, nATRPeriods)
-					Case enuOffsetUnit.Percent
+					Case enuOffsetUnit.enuOffsetUnitPercent
 						fOffset = (dOffset / 100.0#) * fPriorClose
-					Case enuOffsetUnit.Points
+					Case enuOffsetUnit.enuOffsetUnitPoints
 						fOffset = dOffset
-					Case enuOffsetUnit.PIPs
+					Case enuOffsetUnit.enuOffsetUnitPip
 						fOffset = dOffset * oDP.ProfitData.Pip
-					Case enuOffsetUnit.ActualValue, enuOffsetUnit.VirtualLevel
+					Case enuOffsetUnit.enuOffsetUnitNone, enuOffsetUnit.enuOffsetVirtualLevel
 						dLevel = dOffset
 				End Select
 
 			End If
 
-			If (nUnit <> enuOffsetUnit.VirtualLevel) And (nUnit <> enuOffsetUnit.ActualValue) Then
+			If (nUnit <> enuOffsetUnit.enuOffsetVirtualLevel) And (nUnit <> enuOffsetUnit.enuOffsetUnitNone) Then
 				Select Case nDirection
-					Case enuOffsetDirection.AboveLast
+					Case enuOffsetDirection.enuAboveClose
 						dLevel = fClose + fOffset
-					Case enuOffsetDirection.AboveHigh
+					Case enuOffsetDirection.enuAboveHigh
 						dLevel = fHigh + fOffset
-					Case enuOffsetDirection.BelowLast
+					Case enuOffsetDirection.enuBelowClose
 						dLevel = fClose - fOffset
-					Case enuOffsetDirection.BelowLow
+					Case enuOffsetDirection.enuBelowLow
 						dLevel = fLow - fOffset
-					Case enuOffsetDirection.AbovePriorFill
+					Case enuOffsetDirection.enuAbovePriorFill
 						dLevel = dEntry + fOffset
-					Case enuOffsetDirection.BelowPriorFill
+					Case enuOffsetDirection.enuBelowPriorFill
 						dLevel = dEntry - fOffset
-					Case enuOffsetDirection.AbovePriorClose
+					Case enuOffsetDirection.enuAboveClosePrior
 						dLevel = fPriorClose + fOffset
-					Case enuOffsetDirection.AbovePriorHigh
+					Case enuOffsetDirection.enuAboveHighPrior
 						dLevel = fPriorHigh + fOffset
-					Case enuOffsetDirection.BelowPriorClose
+					Case enuOffsetDirection.enuBelowClosePrior
 						dLevel = fPriorClose - fOffset
-					Case enuOffsetDirection.BelowPriorLow
+					Case enuOffsetDirection.enuBelowLowPrior
 						dLevel = fPriorLow - fOffset
-					Case enuOffsetDirection.BelowOpen
+					Case enuOffsetDirection.enuBelowOpen
 						dLevel = fOpen - fOffset
-					Case enuOffsetDirection.AboveOpen
+					Case enuOffsetDirection.enuAboveOpen
 						dLevel = fOpen + fOffset
 
-					Case enuOffsetDirection.BidAskSpread
+					Case enuOffsetDirection.enuBidAskSpread
 						' A long prices from the ask minus the offset and a short from the bid
 						' plus it. Example: ask 2.10, bid 2.00 and 50 percent give an offset of
 						' 0.05, so long gives 2.05 and short gives 2.05.
@@ -1775,9 +1781,9 @@ Public Class COrderUtils
 		Try
 
 			'define a set of defaults
-			Dim nActions() As enuOrderAction = {enuOrderAction.Buy, enuOrderAction.Sell, enuOrderAction.Sell_Short, enuOrderAction.Buy_To_Cover}
-			Dim nTIFs() As enuTimeInForce = {enuTimeInForce.Day, enuTimeInForce.GTC}
-			Dim nTypes() As enuOrderType = {enuOrderType.BarOnOpen, enuOrderType.Limit, enuOrderType.Market, enuOrderType.MarketOnOpen, enuOrderType.MarketOnClose, enuOrderType.StopLimit, enuOrderType.StopMarket}
+			Dim nActions() As enuOrderAction = {enuOrderAction.enuBuy, enuOrderAction.enuSell, enuOrderAction.enuSellShort, enuOrderAction.enuCover}
+			Dim nTIFs() As enuTimeInForce = {enuTimeInForce.enuDay, enuTimeInForce.enuGTC}
+			Dim nTypes() As enuOrderType = {enuOrderType.enuBarOpen, enuOrderType.enuLimit, enuOrderType.enuMarket, enuOrderType.enuMarketOpen, enuOrderType.enuMarketClose, enuOrderType.enuStopLimit, enuOrderType.enuStopMarket}
 			Dim sRoutes() As String = {DefaultRoute}
 			Dim nType As enuOrderType
 			Dim oSupport As IOrderSupport
@@ -1789,17 +1795,17 @@ Public Class COrderUtils
 			oSupport.AllorNone = False
 			For Each nType In nTypes
 				'ADDED:  01/30/2008
-				oSupport.AddOrderTypeSupport(enuSymbolType.Cash, nType, nActions, sRoutes, nTIFs)
-				oSupport.AddOrderTypeSupport(enuSymbolType.Index, nType, nActions, sRoutes, nTIFs)
-				oSupport.AddOrderTypeSupport(enuSymbolType.Futures, nType, nActions, sRoutes, nTIFs)
-				oSupport.AddOrderTypeSupport(enuSymbolType.Option, nType, nActions, sRoutes, nTIFs)
-				oSupport.AddOrderTypeSupport(enuSymbolType.Stock, nType, nActions, sRoutes, nTIFs)
-				oSupport.AddOrderTypeSupport(enuSymbolType.Future_Option, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeForex, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeIndex, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeFuture, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeOption, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeStock, nType, nActions, sRoutes, nTIFs)
+				oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeOption, nType, nActions, sRoutes, nTIFs)
 				' ETF and Forex receive only Market, MarketOnOpen, MarketOnClose and BarOnOpen;
 				' limit and stop types are not added for them.
-				If IsMarketOrder(nType) OrElse nType = enuOrderType.BarOnOpen Then
-					oSupport.AddOrderTypeSupport(enuSymbolType.ETF, nType, nActions, sRoutes, nTIFs)
-					oSupport.AddOrderTypeSupport(enuSymbolType.Forex, nType, nActions, sRoutes, nTIFs)
+				If IsMarketOrder(nType) OrElse nType = enuOrderType.enuBarOpen Then
+					oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeFund, nType, nActions, sRoutes, nTIFs)
+					oSupport.AddOrderTypeSupport(enuSymbolType.enuSymbolTypeForex, nType, nActions, sRoutes, nTIFs)
 				End If
 			Next
 
@@ -1914,7 +1920,7 @@ Public Class COrderUtils
 			' TrailingStop and the TTO types.
 			Select Case nOrderType
 
-				Case enuOrderType.Market
+				Case enuOrderType.enuMarket
 					' A market order with no stop fills at the open for a strategy and at the
 					' close otherwise.
 					If dStopPrice = 0 Then
@@ -1960,7 +1966,7 @@ Public Class COrderUtils
 							dTempPrice = dStopPrice
 							' Example: a sell with stop 50.00 and open 49.00 fills at 49.00. A buy
 							' with stop 50.00 and open 50.40 fills at 50.40.
-							If (nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short) Then
+							If (nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort) Then
 								If (CompareDoubles(dOpenPrice, dTempPrice) <= 0) Then dTempPrice = dOpenPrice
 							Else
 								If (CompareDoubles(dOpenPrice, dTempPrice) >= 0) Then dTempPrice = dOpenPrice
@@ -1968,25 +1974,25 @@ Public Class COrderUtils
 						End If
 					End If
 
-				Case enuOrderType.MarketOnOpen, enuOrderType.BarOnOpen
+				Case enuOrderType.enuMarketOpen, enuOrderType.enuBarOpen
 					dTempPrice = dOpenPrice
 
-				Case enuOrderType.MarketOnClose
+				Case enuOrderType.enuMarketClose
 					dTempPrice = dClosePrice
 
-				Case enuOrderType.StopMarket
+				Case enuOrderType.enuStopMarket
 					' StopMarket fills at the stop unless the bar opened beyond it on the trigger
 					' side, in which case it fills at the open. Example: buy stop 20.00 with open
 					' 20.50 gives 20.50, and with open 19.80 gives 20.00. The bar's high and low
 					' are not consulted.
 					dTempPrice = dStopPrice
-					If (nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short) Then
+					If (nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort) Then
 						If (CompareDoubles(dOpenPrice, dTempPrice) <= 0) Then dTempPrice = dOpenPrice
 					Else
 						If (CompareDoubles(dOpenPrice, dTempPrice) >= 0) Then dTempPrice = dOpenPrice
 					End If
 
-				Case enuOrderType.LimitOnOpen
+				Case enuOrderType.enuLimitOpen
 					'look at the open - which came first - stop loss or limit price
 					'if a stop loss and a limit
 					If (dStopPrice <= 0) Then
@@ -1994,9 +2000,9 @@ Public Class COrderUtils
 						' limit, otherwise at the limit; a sell mirrors this. The high and low are
 						' not checked, so the limit is returned even for a bar that never traded
 						' there.
-						If ((nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
+						If ((nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
 							dTempPrice = dOpenPrice
-						ElseIf ((nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short)) And (CompareDoubles(dOpenPrice, dLimitPrice) >= 0) Then
+						ElseIf ((nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort)) And (CompareDoubles(dOpenPrice, dLimitPrice) >= 0) Then
 							dTempPrice = dOpenPrice
 						Else
 							dTempPrice = dLimitPrice
@@ -2007,7 +2013,7 @@ Public Class COrderUtils
 						' With a stop set, a buy returns the stop only when the limit is at or
 						' above it, and a sell only when the limit is at or below it. Otherwise
 						' the result is 0.
-						If (nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover) Then
+						If (nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover) Then
 							If CompareDoubles(dLimitPrice, dStopPrice) >= 0 Then
 								dTempPrice = dStopPrice
 							End If
@@ -2019,14 +2025,14 @@ Public Class COrderUtils
 
 					End If
 
-				Case enuOrderType.StopLimit
+				Case enuOrderType.enuStopLimit
 
 					'This will result in a fill prior to the next bar (as a rule - no gapping?)- The open is used here - more work is nec
 					'if an SL and LP
 					If dStopPrice <= 0 Then
-						If ((nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
+						If ((nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
 							dTempPrice = dOpenPrice
-						ElseIf ((nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
+						ElseIf ((nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
 							dTempPrice = dOpenPrice
 						Else
 							dTempPrice = dLimitPrice
@@ -2034,7 +2040,7 @@ Public Class COrderUtils
 
 					Else 'what if ALL are set???
 
-						If (nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover) Then
+						If (nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover) Then
 							If CompareDoubles(dLimitPrice, dStopPrice) >= 0 Then
 								dTempPrice = dStopPrice
 							End If
@@ -2076,7 +2082,7 @@ Public Class COrderUtils
 			' uncased types return 0.
 			Select Case nOrderType
 
-				Case enuOrderType.Market
+				Case enuOrderType.enuMarket
 					If dStopPrice = 0 Then
 						If bStrategy Then 'a strategy, you hit the mkt on the open, why would you miss?
 							dTempPrice = dOpenPrice
@@ -2088,7 +2094,7 @@ Public Class COrderUtils
 							Dim bLong As Boolean = (fCloseableQuantity > 0)
 							' True for the Security and Call classes only, and used only in the
 							' position-stop test below.
-							Dim bMultiLeg As Boolean = ((nOrderClass = enuOrderClass.Security) Or (nOrderClass = enuOrderClass.Call))
+							Dim bMultiLeg As Boolean = ((nOrderClass = enuOrderClass.enuStockFuture) Or (nOrderClass = enuOrderClass.enuCall))
 
 							If bPositionStop Then
 
@@ -2153,7 +2159,7 @@ NO_CHECKS:
 							'on the order entries, but on the same "side of the bar" as open for that action - the CQ insures it too would
 							'have filled!
 							dTempPrice = dStopPrice
-							If (nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short) Then
+							If (nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort) Then
 								If (CompareDoubles(dOpenPrice, dTempPrice) <= 0) Then dTempPrice = dOpenPrice
 							Else
 								If (CompareDoubles(dOpenPrice, dTempPrice) >= 0) Then dTempPrice = dOpenPrice
@@ -2161,28 +2167,28 @@ NO_CHECKS:
 						End If
 					End If
 
-				Case enuOrderType.MarketOnOpen, enuOrderType.BarOnOpen
+				Case enuOrderType.enuMarketOpen, enuOrderType.enuBarOpen
 					dTempPrice = dOpenPrice
 
-				Case enuOrderType.MarketOnClose
+				Case enuOrderType.enuMarketClose
 					dTempPrice = dClosePrice
 
-				Case enuOrderType.StopMarket
+				Case enuOrderType.enuStopMarket
 					dTempPrice = dStopPrice
-					If (nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short) Then
+					If (nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort) Then
 						If (CompareDoubles(dOpenPrice, dTempPrice) <= 0) Then dTempPrice = dOpenPrice
 					Else
 						If (CompareDoubles(dOpenPrice, dTempPrice) >= 0) Then dTempPrice = dOpenPrice
 					End If
 
-				Case enuOrderType.LimitOnOpen
+				Case enuOrderType.enuLimitOpen
 
 					'look at the open - which came first - stop loss or limit price
 					'if a stop loss and a limit
 					If (dStopPrice <= 0) Then
-						If ((nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
+						If ((nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
 							dTempPrice = dOpenPrice
-						ElseIf ((nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short)) And (CompareDoubles(dOpenPrice, dLimitPrice) >= 0) Then
+						ElseIf ((nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort)) And (CompareDoubles(dOpenPrice, dLimitPrice) >= 0) Then
 							dTempPrice = dOpenPrice
 						Else
 							dTempPrice = dLimitPrice
@@ -2190,7 +2196,7 @@ NO_CHECKS:
 
 					Else 'what if ALL are set???
 
-						If (nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover) Then
+						If (nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover) Then
 							If CompareDoubles(dLimitPrice, dStopPrice) >= 0 Then
 								dTempPrice = dStopPrice
 							End If
@@ -2202,13 +2208,13 @@ NO_CHECKS:
 
 					End If
 
-				Case enuOrderType.StopLimit
+				Case enuOrderType.enuStopLimit
 
 					'if an SL and LP
 					If dStopPrice <= 0 Then
-						If ((nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
+						If ((nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
 							dTempPrice = dOpenPrice
-						ElseIf ((nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
+						ElseIf ((nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
 							dTempPrice = dOpenPrice
 						Else
 							dTempPrice = dLimitPrice
@@ -2216,7 +2222,7 @@ NO_CHECKS:
 
 					Else 'what if ALL are set???
 
-						If (nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover) Then
+						If (nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover) Then
 							If CompareDoubles(dLimitPrice, dStopPrice) >= 0 Then
 								dTempPrice = dStopPrice
 							End If
@@ -2228,12 +2234,12 @@ NO_CHECKS:
 
 					End If
 
-				Case enuOrderType.LimitOnClose 'guaranteed this
+				Case enuOrderType.enuLimitClose 'guaranteed this
 					' This uses the same open-versus-limit rule as LimitOnOpen without a stop;
 					' dClosePrice plays no part.
-					If ((nOrderAction = enuOrderAction.Buy) Or (nOrderAction = enuOrderAction.Buy_To_Cover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
+					If ((nOrderAction = enuOrderAction.enuBuy) Or (nOrderAction = enuOrderAction.enuCover)) And CompareDoubles(dOpenPrice, dLimitPrice) <= 0 Then
 						dTempPrice = dOpenPrice
-					ElseIf ((nOrderAction = enuOrderAction.Sell) Or (nOrderAction = enuOrderAction.Sell_Short)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
+					ElseIf ((nOrderAction = enuOrderAction.enuSell) Or (nOrderAction = enuOrderAction.enuSellShort)) And CompareDoubles(dOpenPrice, dLimitPrice) >= 0 Then
 						dTempPrice = dOpenPrice
 					Else
 						dTempPrice = dLimitPrice
@@ -2264,8 +2270,8 @@ NO_CHECKS:
 		Try
 
 			Select Case nOrderEvent
-				Case enuOrderEvent.NotSubmitted, enuOrderEvent.Executed, enuOrderEvent.Canceled, enuOrderEvent.CancelRejected, _
-						 enuOrderEvent.ReplacePlaced, enuOrderEvent.ReplaceRejected, enuOrderEvent.Rejected
+				Case enuOrderEvent.enuOrderNotSubmitted, enuOrderEvent.enuOrderExecuted, enuOrderEvent.enuOrderCanceled, enuOrderEvent.enuOrderCancelRejected, _
+						 enuOrderEvent.enuOrderReplacePlaced, enuOrderEvent.enuOrderReplaceRejected, enuOrderEvent.enuOrderRejected
 					Return False
 				Case Else
 					Return True
@@ -2292,9 +2298,9 @@ NO_CHECKS:
 		Try
 
 			Select Case nOrderEvent
-				Case enuOrderEvent.NotSubmitted, enuOrderEvent.Executed, enuOrderEvent.Canceled, enuOrderEvent.CancelRejected, _
-						 enuOrderEvent.ReplacePlaced, enuOrderEvent.ReplaceRejected, enuOrderEvent.Rejected, _
-						 enuOrderEvent.Submitted, enuOrderEvent.Enter
+				Case enuOrderEvent.enuOrderNotSubmitted, enuOrderEvent.enuOrderExecuted, enuOrderEvent.enuOrderCanceled, enuOrderEvent.enuOrderCancelRejected, _
+						 enuOrderEvent.enuOrderReplacePlaced, enuOrderEvent.enuOrderReplaceRejected, enuOrderEvent.enuOrderRejected, _
+						 enuOrderEvent.enuOrderSubmitted, enuOrderEvent.enuOrderEnter
 					Return False
 				Case Else
 					Return True

@@ -72,7 +72,7 @@ Partial Public Class CPeriod
 
         ' This relies on the numeric order of enuPeriodicity. Any code at or below minutely takes
         ' this branch, even when the other side is daily or longer.
-        If nPeriodicityX <= enuPeriodicity.minutely OrElse nPeriodicityY <= enuPeriodicity.minutely Then
+        If nPeriodicityX <= enuPeriodicity.enuPeriodMinutes OrElse nPeriodicityY <= enuPeriodicity.enuPeriodMinutes Then
             ' Non-calculated periodicities sort before calculated ones. Within the same group the
             ' enum codes decide, so compression plays no part in this branch.
             If IsCalculated(nPeriodicityX) = IsCalculated(nPeriodicityY) Then
@@ -90,8 +90,8 @@ Partial Public Class CPeriod
             Dim ndailyTicksX, ndailyTicksY As Integer
             ' The calendars are fetched from goTradePeriodMgr on every comparison that reaches
             ' this branch, including every comparison made during a sort.
-            Dim tmpTFCalD As INSTradePeriodPC = goTradePeriodMgr(enuPeriodicity.daily, 1)
-            Dim tmpTFCalW As INSTradePeriodPC = goTradePeriodMgr(enuPeriodicity.weekly, 1)
+            Dim tmpTFCalD As INSTradePeriodPC = goTradePeriodMgr(enuPeriodicity.enuPeriodDaily, 1)
+            Dim tmpTFCalW As INSTradePeriodPC = goTradePeriodMgr(enuPeriodicity.enuPeriodWeekly, 1)
             Dim tmpDbefore As Date = tmpTFCalW.PrevTradeDate(tmpTFCalW.MakeTradeDate(tmpStartDate))
             ' The weekly trade date of the reference date and the weekly trade date before it
             ' bracket one week. Counting daily bars between them gives the trading days per week.
@@ -100,31 +100,31 @@ Partial Public Class CPeriod
             Dim ndailyTicks As Integer = Math.Abs(tmpTFCalD.NumTradeBarsBetween(tmpTFCalW.MakeTradeDate(tmpStartDate), tmpDbefore))
 
 
-            If nPeriodicityX = enuPeriodicity.daily Then
+            If nPeriodicityX = enuPeriodicity.enuPeriodDaily Then
                 ndailyTicksX = nCompressionX
-            ElseIf nPeriodicityX = enuPeriodicity.weekly Then
+            ElseIf nPeriodicityX = enuPeriodicity.enuPeriodWeekly Then
                 ndailyTicksX = ndailyTicks * nCompressionX
-            ElseIf nPeriodicityX = enuPeriodicity.monthly Then
+            ElseIf nPeriodicityX = enuPeriodicity.enuPeriodMonthly Then
                 ' Months, quarters and years are estimated from the week length. With 5 trading
                 ' days per week, a month is Round(5 * 4.4) = 22 days, a quarter 5 * 13 = 65 and a
                 ' year 5 * 52 = 260, each multiplied by the compression. So 3 MONTHS (66) sorts
                 ' after 1 QUARTER (65).
                 ndailyTicksX = CInt(Math.Round(ndailyTicks * 4.4) * nCompressionX)
-            ElseIf nPeriodicityX = enuPeriodicity.quarterly Then
+            ElseIf nPeriodicityX = enuPeriodicity.enuPeriodQuarterly Then
                 ndailyTicksX = ndailyTicks * 13 * nCompressionX
-            ElseIf nPeriodicityX = enuPeriodicity.yearly Then
+            ElseIf nPeriodicityX = enuPeriodicity.enuPeriodYearly Then
                 ndailyTicksX = ndailyTicks * 52 * nCompressionX
             End If
 
-            If nPeriodicityY = enuPeriodicity.daily Then
+            If nPeriodicityY = enuPeriodicity.enuPeriodDaily Then
                 ndailyTicksY = nCompressionY
-            ElseIf nPeriodicityY = enuPeriodicity.weekly Then
+            ElseIf nPeriodicityY = enuPeriodicity.enuPeriodWeekly Then
                 ndailyTicksY = ndailyTicks * nCompressionY
-            ElseIf nPeriodicityY = enuPeriodicity.monthly Then
+            ElseIf nPeriodicityY = enuPeriodicity.enuPeriodMonthly Then
                 ndailyTicksY = CInt(Math.Round(ndailyTicks * 4.4) * nCompressionY)
-            ElseIf nPeriodicityY = enuPeriodicity.quarterly Then
+            ElseIf nPeriodicityY = enuPeriodicity.enuPeriodQuarterly Then
                 ndailyTicksY = ndailyTicks * 13 * nCompressionY
-            ElseIf nPeriodicityY = enuPeriodicity.yearly Then
+            ElseIf nPeriodicityY = enuPeriodicity.enuPeriodYearly Then
                 ndailyTicksY = ndailyTicks * 52 * nCompressionY
             End If
 
@@ -209,7 +209,7 @@ Partial Public Class CPeriod
         Try
             Dim sParamDescr As String, _
                 sParamUD As String = String.Empty, _
-                nPriceUnit As enuPriceUnit = enuPriceUnit.value, _
+                nPriceUnit As enuPriceUnit = enuPriceUnit.enuPriceUnitNone, _
                 fParamValue As Single, _
                 bParamUpdateOnTicks As Boolean, _
                 nParamAVGPeriods As Integer, fParamR As Single, _
@@ -234,22 +234,22 @@ Partial Public Class CPeriod
             ' short formats give "A(14)" and long formats "Atr(14)"; VOLUME uses "AV(14)" and
             ' "AvgVol(14)".
             If HasParameters(nPeriodicity) Then
-                If nPriceUnit = enuPriceUnit.value Then
+                If nPriceUnit = enuPriceUnit.enuPriceUnitNone Then
                     If nFormat = enuCPeriodDescription.enuShort OrElse nFormat = enuCPeriodDescription.enuShortTL OrElse _
                        nFormat = enuCPeriodDescription.enuXShort OrElse nFormat = enuCPeriodDescription.enuXShortTL Then
-                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.VOLUME, "S", "P")
+                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.enuPeriodVolume, "S", "P")
                     Else
-                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.VOLUME, "Shares", "Pt")
+                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.enuPeriodVolume, "Shares", "Pt")
                     End If
-                ElseIf nPriceUnit = enuPriceUnit.percent Then
+                ElseIf nPriceUnit = enuPriceUnit.enuPriceUnitPercent Then
                     sParamUD = "%"
                 Else
                     If nFormat = enuCPeriodDescription.enuShort OrElse nFormat = enuCPeriodDescription.enuShortTL OrElse _
                        nFormat = enuCPeriodDescription.enuXShort OrElse nFormat = enuCPeriodDescription.enuXShortTL Then
-                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.VOLUME, "AV(", "A(") & _
+                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.enuPeriodVolume, "AV(", "A(") & _
                                    nParamAVGPeriods.ToString & ")"
                     Else
-                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.VOLUME, "AvgVol(", "Atr(") & _
+                        sParamUD = TIIf(nPeriodicity = enuPeriodicity.enuPeriodVolume, "AvgVol(", "Atr(") & _
                                    nParamAVGPeriods.ToString & ")"
                     End If
                 End If
@@ -270,7 +270,7 @@ Partial Public Class CPeriod
             Select Case nFormat
                 Case enuCPeriodDescription.enuRegular
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             ' enuRegular describes the base from the separate base fields. Unlike
                             ' the other formats, it does not decode a base out of the compression
                             ' when the period is its own base.
@@ -280,7 +280,7 @@ Partial Public Class CPeriod
                                 sRes = "3LINE BREAK"
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity <> nPeriodicity Then
                                 ' Format$ follows the current culture, so 2.5 prints as "2,5"
                                 ' where the comma is the decimal separator. ParseTimeframe reads
@@ -290,59 +290,59 @@ Partial Public Class CPeriod
                                 sRes = "VOLUME - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RANGE - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RANGE - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RENKO - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RENKO - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "HEIKINASHI - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             Else
                                 sRes = "HEIKINASHI"
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "POINT&FIGURE - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "POINT&FIGURE - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             ' A compression of 1 or less prints the singular name, without a
                             ' number except for minutes. GetTimeframe then keeps its default of 1,
                             ' so 0 and negative compressions come back as 1.
                             sRes = TIIf(nCompression <= 1, "TICK", (Format$(nCompression) & " TICKS"))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, "1 MINUTE", (Format$(nCompression) & " MINUTES"))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, "DAILY", (Format$(nCompression) & " DAYS"))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, "WEEKLY", (Format$(nCompression) & " WEEKS"))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, "MONTHLY", (Format$(nCompression) & " MONTHS"))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, "QUARTERLY", (Format$(nCompression) & " QUARTERS"))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, "YEARLY", (Format$(nCompression) & " YEARS"))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = "ALL"
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuRegularTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 ' A three line break that is its own base carries its real base
                                 ' packed into the compression. Decoding replaces the base
@@ -357,63 +357,63 @@ Partial Public Class CPeriod
                                 sRes = TL("3LINE BREAK - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("VOLUME - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("VOLUME - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RANGE - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RANGE - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RENKO - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RENKO - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("HEIKINASHI")
                             Else
                                 sRes = TL("HEIKINASHI - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("POINT&FIGURE - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("POINT&FIGURE - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, TL("TICK"), (TL("%1 TICKS", nCompression)))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, TL("1 MINUTE"), (TL("%1 MINUTES", nCompression)))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, TL("DAILY"), (TL("%1 DAYS", nCompression)))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, TL("WEEKLY"), (TL("%1 WEEKS", nCompression)))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, TL("MONTHLY"), (TL("%1 MONTHS", nCompression)))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, TL("QUARTERLY"), (TL("%1 QUARTERS", nCompression)))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, TL("YEARLY"), (TL("%1 YEARS", nCompression)))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = TL("ALL")
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuNiceCase
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = "3Line Break - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
@@ -421,63 +421,63 @@ Partial Public Class CPeriod
                                 sRes = "3Line Break - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "Volume - " & Format$(fParamValue) & sParamUD & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "Volume - " & Format$(fParamValue) & sParamUD
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "Range - " & Format$(fParamValue) & sParamUD & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "Range - " & Format$(fParamValue) & sParamUD
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "Renko - " & Format$(fParamValue) & sParamUD & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "Renko - " & Format$(fParamValue) & sParamUD
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = "HeikinAshi"
                             Else
                                 sRes = "HeikinAshi - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "Point&Figure - " & Format$(fParamValue) & sParamUD & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "Point&Figure - " & Format$(fParamValue) & sParamUD
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, "Tick", (Format$(nCompression) & " Ticks"))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, "1 Minute", (Format$(nCompression) & " Minutes"))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, "Daily", (Format$(nCompression) & " Days"))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, "Weekly", (Format$(nCompression) & " Weeks"))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, "Monthly", (Format$(nCompression) & " Months"))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, "Quarterly", (Format$(nCompression) & " Quarters"))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, "Yearly", (Format$(nCompression) & " Years"))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = "All"
                         Case Else
                             sRes = "Unknown"
                     End Select
                 Case enuCPeriodDescription.enuNiceCaseTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = TL("3Line Break - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
@@ -485,63 +485,63 @@ Partial Public Class CPeriod
                                 sRes = TL("3Line Break - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("Volume - %1%2", Format$(fParamValue), sParamUD)
                             Else
                                 sRes = TL("Volume - %1%2/%3:%4", Format$(fParamValue), sParamUD, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("Range - %1%2", Format$(fParamValue), sParamUD)
                             Else
                                 sRes = TL("Range - %1%2/%3:%4", Format$(fParamValue), sParamUD, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("Renko - %1%2", Format$(fParamValue), sParamUD)
                             Else
                                 sRes = TL("Renko - %1%2/%3:%4", Format$(fParamValue), sParamUD, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("HeikinAshi")
                             Else
                                 sRes = TL("HeikinAshi - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("Point&Figure - %1%2", Format$(fParamValue), sParamUD)
                             Else
                                 sRes = TL("Point&Figure - %1%2/%3:%4", Format$(fParamValue), sParamUD, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, TL("Tick"), (TL("%1 Ticks", nCompression)))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, TL("1 Minute"), (TL("%1 Minutes", nCompression)))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, TL("Daily"), (TL("%1 Days", nCompression)))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, TL("Weekly"), (TL("%1 Weeks", nCompression)))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, TL("Monthly"), (TL("%1 Months", nCompression)))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, TL("Quarterly"), (TL("%1 Quarters", nCompression)))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, TL("Yearly"), (TL("%1 Years", nCompression)))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = TL("All")
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuShort
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = "3LPB - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
@@ -549,7 +549,7 @@ Partial Public Class CPeriod
                                 sRes = "3LPB" & " - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity <> nPeriodicity Then
                                 ' The short format joins value and base with ",", while the
                                 ' translated short and both extra-short formats use "/".
@@ -558,57 +558,57 @@ Partial Public Class CPeriod
                                 sRes = "VOL - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RN - " & Format$(fParamValue) & sParamUD.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RN - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RK - " & Format$(fParamValue) & sParamUD.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RK - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = "HA"
                             Else
                                 sRes = "HA - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "P&F - " & Format$(fParamValue) & sParamUD.ToUpper & "," & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "P&F - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, "T", (Format$(nCompression) & " T"))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, "1 M", (Format$(nCompression) & " M"))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             ' Short day names are "DAY" and "DAYS", whereas enuXShort uses "D".
                             sRes = TIIf(nCompression <= 1, "DAY", (Format$(nCompression) & " DAYS"))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, "WK", (Format$(nCompression) & " WK"))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, "MN", (Format$(nCompression) & " MN"))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, "QT", (Format$(nCompression) & " QT"))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, "YR", (Format$(nCompression) & " YR"))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = "ALL"
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuShortTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = TL("3LPB - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
@@ -616,63 +616,63 @@ Partial Public Class CPeriod
                                 sRes = TL("3LPB - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("VOL - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("VOL - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RN - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RN - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RK - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RK - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("HA")
                             Else
                                 sRes = TL("HA - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("P&F - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("P&F - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, TL("T"), (TL("%1 T", nCompression)))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, TL("1 M"), (TL("%1 M", nCompression)))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, TL("DAY"), (TL("%1 DAYS", nCompression)))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, TL("WK"), (TL("%1 WK", nCompression)))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, TL("MN"), (TL("%1 MN", nCompression)))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, TL("QT"), (TL("%1 QT", nCompression)))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, TL("YR"), (TL("%1 YR", nCompression)))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = TL("ALL")
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuXShort
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = "3LPB-" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
@@ -680,63 +680,63 @@ Partial Public Class CPeriod
                                 sRes = "3LPB" & "-" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "V - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "V - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RN - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RN - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "RK - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "RK - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = "HA"
                             Else
                                 sRes = "HA - " & GetDescription(nBasePeriodicity, nBaseCompression, nFormat)
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity <> nPeriodicity Then
                                 sRes = "PF - " & Format$(fParamValue) & sParamUD.ToUpper & "/" & GetDescription(nBasePeriodicity, nBaseCompression, nFormat) & ":" & sParamDescr
                             Else
                                 sRes = "PF - " & Format$(fParamValue) & sParamUD.ToUpper
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, "T", (Format$(nCompression) & " T"))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, "1 M", (Format$(nCompression) & " M"))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, "D", (Format$(nCompression) & " D"))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, "W", (Format$(nCompression) & " W"))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, "MN", (Format$(nCompression) & " MN"))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, "Q", (Format$(nCompression) & " Q"))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, "Y", (Format$(nCompression) & " Y"))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = "A"
                         Case Else
                             sRes = "UNKNOWN"
                     End Select
                 Case enuCPeriodDescription.enuXShortTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.threelinebreak
+                        Case enuPeriodicity.enuPeriodThreeLineBreak
                             If nBasePeriodicity = nPeriodicity Then
                                 Call DecodeCompression(nCompression, nBasePeriodicity, nBaseCompression)
                                 sRes = TL("3LPB-%1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
@@ -744,56 +744,56 @@ Partial Public Class CPeriod
                                 sRes = TL("3LPB-%1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.VOLUME
+                        Case enuPeriodicity.enuPeriodVolume
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("V - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("V - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RANGE
+                        Case enuPeriodicity.enuPeriodRange
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RN - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RN - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.RENKO
+                        Case enuPeriodicity.enuPeriodRenko
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("RK - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("RK - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.HeikinAshi
+                        Case enuPeriodicity.enuPeriodHeikinAshi
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("HA")
                             Else
                                 sRes = TL("HA - %1", GetDescription(nBasePeriodicity, nBaseCompression, nFormat))
                             End If
 
-                        Case enuPeriodicity.POINTANDFIGURE
+                        Case enuPeriodicity.enuPeriodPointAndFigure
                             If nBasePeriodicity = nPeriodicity Then
                                 sRes = TL("PF - %1%2", Format$(fParamValue), sParamUD.ToUpper)
                             Else
                                 sRes = TL("PF - %1%2/%3:%4", Format$(fParamValue), sParamUD.ToUpper, GetDescription(nBasePeriodicity, nBaseCompression, nFormat), sParamDescr)
                             End If
 
-                        Case enuPeriodicity.TICK
+                        Case enuPeriodicity.enuPeriodTicks
                             sRes = TIIf(nCompression <= 1, TL("T"), (TL("%1 T", nCompression)))
-                        Case enuPeriodicity.minutely
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRes = TIIf(nCompression <= 1, TL("1 M"), (TL("%1 M", nCompression)))
-                        Case enuPeriodicity.daily
+                        Case enuPeriodicity.enuPeriodDaily
                             sRes = TIIf(nCompression <= 1, TL("D"), (TL("%1 D", nCompression)))
-                        Case enuPeriodicity.weekly
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRes = TIIf(nCompression <= 1, TL("W"), (TL("%1 W", nCompression)))
-                        Case enuPeriodicity.monthly
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRes = TIIf(nCompression <= 1, TL("MN"), (TL("%1 MN", nCompression)))
-                        Case enuPeriodicity.quarterly
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRes = TIIf(nCompression <= 1, TL("Q"), (TL("%1 Q", nCompression)))
-                        Case enuPeriodicity.yearly
+                        Case enuPeriodicity.enuPeriodYearly
                             sRes = TIIf(nCompression <= 1, TL("Y"), (TL("%1 Y", nCompression)))
-                        Case enuPeriodicity.ALL
+                        Case enuPeriodicity.enuPeriodAll
                             sRes = TL("A")
                         Case Else
                             sRes = "UNKNOWN"
@@ -872,27 +872,27 @@ Partial Public Class CPeriod
             ' bTmp is always True, so each test simply means "descriptions are equal". The order
             ' matters: time-based and tick names are tried first against the whole text, and
             ' calculated types against the main part split off by ParseTimeframe.
-            If bTmp = (StrComp(GetDescription(enuPeriodicity.minutely, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.minutely
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.daily, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.daily
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.weekly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.weekly
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.monthly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.monthly
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.quarterly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.quarterly
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.yearly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.yearly
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.TICK, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.TICK
+            If bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodMinutes, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodMinutes
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodDaily, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodDaily
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodWeekly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodWeekly
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodMonthly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodMonthly
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodQuarterly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodQuarterly
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodYearly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodYearly
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodTicks, nCompression, nFormat), sDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodTicks
                 ' A tick period gets minutely 1 as its base. The base assignment at the end does
                 ' not cover TICK, because IsTimeBased is False for it.
-                nBasePeriodicity = enuPeriodicity.minutely
+                nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
                 nBaseCompression = 1
 
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.threelinebreak, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.threelinebreak
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodThreeLineBreak, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
                 ' The base part is parsed by a recursive call. Its own base and parameters go to
                 ' temporaries passed as Nothing and are dropped.
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
@@ -901,23 +901,23 @@ Partial Public Class CPeriod
                 ' can still be described with its base later through DecodeCompression.
                 nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
 
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.HeikinAshi, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.HeikinAshi
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodHeikinAshi, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
+                nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
                 nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
 
             ElseIf bTmp = (StrComp( _
-                        GetDescription(enuPeriodicity.VOLUME, nCompression, sParameters, nFormat), _
+                        GetDescription(enuPeriodicity.enuPeriodVolume, nCompression, sParameters, nFormat), _
                         sMainDescription, CompareMethod.Text) = 0) Then
                 ' This test regenerates the text with the sParameters from ParseTimeframe.
                 ' GetDescription raises for these types when that string is empty, which is why
                 ' plain periods are tested first.
-                nPeriodicity = enuPeriodicity.VOLUME
+                nPeriodicity = enuPeriodicity.enuPeriodVolume
                 ' A VOLUME period in plain value units keeps compression 1. Other units pack unit
                 ' and value with the price-unit CodeCompression; for example, unit code 1 with 2.5
                 ' gives 8217.
-                If nParamType = enuPriceUnit.value Then
+                If nParamType = enuPriceUnit.enuPriceUnitNone Then
                     nCompression = 1
                 Else
                     nCompression = CodeCompression(nParamType, fParamValue)
@@ -925,29 +925,29 @@ Partial Public Class CPeriod
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
             ElseIf bTmp = (StrComp( _
-                        GetDescription(enuPeriodicity.RANGE, nCompression, sParameters, nFormat), _
+                        GetDescription(enuPeriodicity.enuPeriodRange, nCompression, sParameters, nFormat), _
                         sMainDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.RANGE
+                nPeriodicity = enuPeriodicity.enuPeriodRange
                 nCompression = CodeCompression(nParamType, fParamValue)
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
             ElseIf bTmp = (StrComp( _
-                        GetDescription(enuPeriodicity.RENKO, nCompression, sParameters, nFormat), _
+                        GetDescription(enuPeriodicity.enuPeriodRenko, nCompression, sParameters, nFormat), _
                         sMainDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.RENKO
+                nPeriodicity = enuPeriodicity.enuPeriodRenko
                 nCompression = CodeCompression(nParamType, fParamValue)
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
             ElseIf bTmp = (StrComp( _
-                        GetDescription(enuPeriodicity.POINTANDFIGURE, nCompression, sParameters, nFormat), _
+                        GetDescription(enuPeriodicity.enuPeriodPointAndFigure, nCompression, sParameters, nFormat), _
                         sMainDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.POINTANDFIGURE
+                nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
                 nCompression = CodeCompression(nParamType, fParamValue)
                 GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
-            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.ALL, nCompression, nFormat), _
+            ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodAll, nCompression, nFormat), _
                                   sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = enuPeriodicity.ALL
+                nPeriodicity = enuPeriodicity.enuPeriodAll
             ElseIf bTmp = (StrComp(GetDescription(-100, nCompression, nFormat), _
                                   sDescription, CompareMethod.Text) = 0) Then
                 nPeriodicity = -100
@@ -970,7 +970,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' The timeframe is an Intraday one.
     ''' </summary>
-    Public ReadOnly Property Intraday() As Boolean
+    Public ReadOnly Property Intraday() As Boolean Implements IPeriod.Intraday
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -986,7 +986,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Returns <c>True</c> if period is a regular timeframe, not calculated at all.
     ''' </summary>
-    Public ReadOnly Property TimeBased() As Boolean
+    Public ReadOnly Property TimeBased() As Boolean Implements IPeriod.TimeBased
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1004,7 +1004,7 @@ Partial Public Class CPeriod
     '''  considered being base periodicities.
     ''' </summary>
     ''' <returns><c>True</c> if period is considered to be a calculated, altered timeframe.</returns>
-    Public ReadOnly Property Calculated() As Boolean
+    Public ReadOnly Property Calculated() As Boolean Implements IPeriod.Calculated
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1026,8 +1026,8 @@ Partial Public Class CPeriod
         Try
             ' Only minutely and tick count as intraday. FieldPrefix relies on this to always print
             ' their compression.
-            Return nPeriodicity = enuPeriodicity.minutely OrElse _
-                   nPeriodicity = enuPeriodicity.TICK
+            Return nPeriodicity = enuPeriodicity.enuPeriodMinutes OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodTicks
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1049,13 +1049,13 @@ Partial Public Class CPeriod
         Try
             ' HeikinAshi counts as time based even though IsCalculated also returns True for it.
             ' TICK belongs to neither set.
-            Return nPeriodicity = enuPeriodicity.minutely OrElse _
-                   nPeriodicity = enuPeriodicity.daily OrElse _
-                   nPeriodicity = enuPeriodicity.weekly OrElse _
-                   nPeriodicity = enuPeriodicity.monthly OrElse _
-                   nPeriodicity = enuPeriodicity.quarterly OrElse _
-                   nPeriodicity = enuPeriodicity.yearly OrElse _
-                   nPeriodicity = enuPeriodicity.HeikinAshi
+            Return nPeriodicity = enuPeriodicity.enuPeriodMinutes OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodDaily OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodWeekly OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodMonthly OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodQuarterly OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodYearly OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1074,13 +1074,13 @@ Partial Public Class CPeriod
         Try
             ' ComparePC sorts every member of this set after the non-calculated periods when
             ' minutely or lower is involved.
-            Return nPeriodicity = enuPeriodicity.threelinebreak OrElse _
-                   nPeriodicity = enuPeriodicity.percentagereversal OrElse _
-                    nPeriodicity = enuPeriodicity.RENKO OrElse _
-                    nPeriodicity = enuPeriodicity.POINTANDFIGURE OrElse _
-                    nPeriodicity = enuPeriodicity.VOLUME OrElse _
-                    nPeriodicity = enuPeriodicity.RANGE OrElse _
-                    nPeriodicity = enuPeriodicity.HeikinAshi
+            Return nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak OrElse _
+                   nPeriodicity = enuPeriodicity.enuPeriodKagi OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodRenko OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodVolume OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodRange OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1099,11 +1099,11 @@ Partial Public Class CPeriod
         Try
             ' threelinebreak and HeikinAshi are calculated but take no parameter string. These
             ' five raise in GetDescription when they have none.
-            Return nPeriodicity = enuPeriodicity.percentagereversal OrElse _
-                        nPeriodicity = enuPeriodicity.POINTANDFIGURE OrElse _
-                        nPeriodicity = enuPeriodicity.RANGE OrElse _
-                        nPeriodicity = enuPeriodicity.VOLUME OrElse _
-                        nPeriodicity = enuPeriodicity.RENKO
+            Return nPeriodicity = enuPeriodicity.enuPeriodKagi OrElse _
+                        nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure OrElse _
+                        nPeriodicity = enuPeriodicity.enuPeriodRange OrElse _
+                        nPeriodicity = enuPeriodicity.enuPeriodVolume OrElse _
+                        nPeriodicity = enuPeriodicity.enuPeriodRenko
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1122,13 +1122,13 @@ Partial Public Class CPeriod
         Dim sProcName As String = String.Empty
         Try
             ' Unlike IsCalculated, this set includes TICK and excludes HeikinAshi.
-            Return nPeriodicity = enuPeriodicity.TICK OrElse _
-                    nPeriodicity = enuPeriodicity.VOLUME OrElse _
-                    nPeriodicity = enuPeriodicity.RANGE OrElse _
-                    nPeriodicity = enuPeriodicity.percentagereversal OrElse _
-                    nPeriodicity = enuPeriodicity.RENKO OrElse _
-                    nPeriodicity = enuPeriodicity.POINTANDFIGURE OrElse _
-                    nPeriodicity = enuPeriodicity.threelinebreak
+            Return nPeriodicity = enuPeriodicity.enuPeriodTicks OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodVolume OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodRange OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodKagi OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodRenko OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure OrElse _
+                    nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1324,7 +1324,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' If available, the parameters of the periodicity.
     ''' </summary>
-    Public ReadOnly Property Parameters() As String
+    Public ReadOnly Property Parameters() As String Implements IPeriod.Parameters
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1340,7 +1340,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, readable plain text specification.
     ''' </summary>
-    Public Property Description() As String
+    Public Property Description() As String Implements IPeriod.Description
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1401,7 +1401,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, readable plain text specification.
     ''' </summary>
-    Public Property DescriptionTL() As String
+    Public Property DescriptionTL() As String Implements IPeriod.DescriptionTL
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1420,7 +1420,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, short textual description.
     ''' </summary>
-    Public Property ShortDescription() As String
+    Public Property ShortDescription() As String Implements IPeriod.ShortDescription
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1439,7 +1439,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, short textual description.
     ''' </summary>
-    Public Property ShortDescriptionTL() As String
+    Public Property ShortDescriptionTL() As String Implements IPeriod.ShortDescriptionTL
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1458,7 +1458,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, extremley short textual description.
     ''' </summary>
-    Public Property XShortDescription() As String
+    Public Property XShortDescription() As String Implements IPeriod.XShortDescription
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1477,7 +1477,7 @@ Partial Public Class CPeriod
     ''' <summary>
     ''' Get or set the timeframe setting from NICE, extremley short textual description.
     ''' </summary>
-    Public Property XShortDescriptionTL() As String
+    Public Property XShortDescriptionTL() As String Implements IPeriod.XShortDescriptionTL
         Get
             Dim sProcName As String = String.Empty
             Try
@@ -1534,7 +1534,7 @@ Partial Public Class CPeriod
             ' already forces every non-minutely compression to 1, so in effect the cap limits
             ' minutes.
             If Not IsNonTimeBased(nPeriodicity) AndAlso nCompression > 1000 Then nCompression = 1000
-            If nPeriodicity <> enuPeriodicity.minutely Then nCompression = 1
+            If nPeriodicity <> enuPeriodicity.enuPeriodMinutes Then nCompression = 1
 
             ' The base fields are not clamped here: "2000 MINUTES" ends as minutely 1000 with a
             ' minutely 2000 base.
@@ -1572,56 +1572,56 @@ Partial Public Class CPeriod
             nPos = InStr(sDescription, "D", CompareMethod.Text)
             ' "D" within the first four characters means daily. It is tested first, so "DAILY" is
             ' not taken as yearly because of its "Y", and "15 DAYS" counts as daily.
-            If nPos >= 1 And nPos <= 4 Then nPeriodicity = enuPeriodicity.daily
+            If nPos >= 1 And nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodDaily
             ' "ND" will not work, but this is not a problem in our case...
             nPos = InStr(sDescription, "W", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.weekly
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodWeekly
             ' "MN" and "MO" come before the single "M", so "MONTHLY" and "2 MN" are read as
             ' monthly rather than minutely. InStr with Text compare ignores case.
             nPos = InStr(sDescription, "MN", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.monthly
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
             nPos = InStr(sDescription, "MO", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.monthly
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
             nPos = InStr(sDescription, "Q", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.quarterly
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodQuarterly
             nPos = InStr(sDescription, "Y", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.yearly
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodYearly
             ' Minute, tick, volume and range markers may sit one position further, up to the fifth
             ' character, as the "M" in "120 M" does.
             nPos = InStr(sDescription, "M", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.minutely
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodMinutes
             nPos = InStr(sDescription, "T", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.TICK
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodTicks
             nPos = InStr(sDescription, "V", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.VOLUME
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodVolume
             nPos = InStr(sDescription, "R", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.RANGE
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodRange
 
             ' From here on, chart-type markers are found anywhere in the text, except "3L", which
             ' must start within the first three characters.
             nPos = InStr(sDescription, "3L", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 3 Then nPeriodicity = enuPeriodicity.threelinebreak
+            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 3 Then nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
             nPos = InStr(sDescription, "RK", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.RENKO
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
             nPos = InStr(sDescription, "RENKO", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.RENKO
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
             nPos = InStr(sDescription, "HA", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.HeikinAshi
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
             nPos = InStr(sDescription, "HeikinAshi", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.HeikinAshi
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
             nPos = InStr(sDescription, "Point&Figure", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.POINTANDFIGURE
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "P&F", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.POINTANDFIGURE
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "PF", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.POINTANDFIGURE
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "KG", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.percentagereversal
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
             nPos = InStr(sDescription, "KAGI", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.percentagereversal
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
 
             nPos = InStr(sDescription, "PF", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.POINTANDFIGURE
+            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
 
             ' Reads the longest numeric prefix of up to five characters, as GetTimeframe does.
             ' nCompression starts at 0, so text without digits ends with 1.
@@ -1633,7 +1633,7 @@ Partial Public Class CPeriod
             If nCompression <= 0 Then nCompression = 1
 
             ' fix things
-            If nPeriodicity <> enuPeriodicity.minutely Then nCompression = 1
+            If nPeriodicity <> enuPeriodicity.enuPeriodMinutes Then nCompression = 1
 
             mnPeriodicity = nPeriodicity
             mnCompression = nCompression
@@ -1724,31 +1724,31 @@ Partial Public Class CPeriod
         Try
             Dim sPrefix As String = ""
             Select Case nPeriodicity
-                Case enuPeriodicity.yearly
+                Case enuPeriodicity.enuPeriodYearly
                     sPrefix = "y"
-                Case enuPeriodicity.quarterly
+                Case enuPeriodicity.enuPeriodQuarterly
                     sPrefix = "q"
-                Case enuPeriodicity.monthly
+                Case enuPeriodicity.enuPeriodMonthly
                     sPrefix = "o"
-                Case enuPeriodicity.weekly
+                Case enuPeriodicity.enuPeriodWeekly
                     sPrefix = "w"
-                Case enuPeriodicity.daily
+                Case enuPeriodicity.enuPeriodDaily
                     sPrefix = "d"
-                Case enuPeriodicity.minutely
+                Case enuPeriodicity.enuPeriodMinutes
                     sPrefix = "m"
-                Case enuPeriodicity.TICK
+                Case enuPeriodicity.enuPeriodTicks
                     sPrefix = "t"
-                Case enuPeriodicity.VOLUME
+                Case enuPeriodicity.enuPeriodVolume
                     sPrefix = "s"
-                Case enuPeriodicity.RANGE
+                Case enuPeriodicity.enuPeriodRange
                     sPrefix = "r"
-                Case enuPeriodicity.threelinebreak
+                Case enuPeriodicity.enuPeriodThreeLineBreak
                     sPrefix = "p"
-                Case enuPeriodicity.RENKO
+                Case enuPeriodicity.enuPeriodRenko
                     sPrefix = "e"
-                Case enuPeriodicity.POINTANDFIGURE
+                Case enuPeriodicity.enuPeriodPointAndFigure
                     sPrefix = "x"
-                Case enuPeriodicity.HeikinAshi
+                Case enuPeriodicity.enuPeriodHeikinAshi
                     sPrefix = "h"
             End Select
             ' Compressions of 1 or less stay implicit, except for minutes and ticks, whose prefix
@@ -1816,43 +1816,43 @@ Partial Public Class CPeriod
 
             Select Case sChar
                 Case "y"
-                    nPeriodicity = enuPeriodicity.yearly
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
                     bPre = True
                 Case "q"
-                    nPeriodicity = enuPeriodicity.quarterly
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     bPre = True
                 Case "o"
-                    nPeriodicity = enuPeriodicity.monthly
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
                     bPre = True
                 Case "w"
-                    nPeriodicity = enuPeriodicity.weekly
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
                     bPre = True
                 Case "d"
-                    nPeriodicity = enuPeriodicity.daily
+                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                     bPre = True
                 Case "m"
-                    nPeriodicity = enuPeriodicity.minutely
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     bPre = True
                 Case "t"
-                    nPeriodicity = enuPeriodicity.TICK
+                    nPeriodicity = enuPeriodicity.enuPeriodTicks
                     bPre = True
                 Case "s"
-                    nPeriodicity = enuPeriodicity.VOLUME
+                    nPeriodicity = enuPeriodicity.enuPeriodVolume
                     bPre = True
                 Case "r"
-                    nPeriodicity = enuPeriodicity.RANGE
+                    nPeriodicity = enuPeriodicity.enuPeriodRange
                     bPre = True
                 Case "p"
-                    nPeriodicity = enuPeriodicity.threelinebreak
+                    nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
                     bPre = True
                 Case "e"
-                    nPeriodicity = enuPeriodicity.RENKO
+                    nPeriodicity = enuPeriodicity.enuPeriodRenko
                     bPre = True
                 Case "x"
-                    nPeriodicity = enuPeriodicity.POINTANDFIGURE
+                    nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
                     bPre = True
                 Case "h"
-                    nPeriodicity = enuPeriodicity.HeikinAshi
+                    nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
                     bPre = True
             End Select
 
@@ -1900,7 +1900,7 @@ Partial Public Class CPeriod
             ' Without a prefix, the outputs become TICK, compression 0 and the full name. Only the
             ' return value tells this apart from a real prefix.
             If Not bPre Then
-                nPeriodicity = enuPeriodicity.TICK
+                nPeriodicity = enuPeriodicity.enuPeriodTicks
                 nCompression = 0
                 sCleanFieldName = sFieldName
             End If
@@ -2071,7 +2071,7 @@ Partial Public Class CPeriod
             ss = sParams.Split(CChar("|"))
 
             fParamValue = CSng(StringToDecimalUS(ss(0)))
-            nParamType = enuPriceUnit.value
+            nParamType = enuPriceUnit.enuPriceUnitNone
             nATRPeriods = 0
             fUserParam1 = 0
             bUpdateOnTicks = True
@@ -2163,17 +2163,17 @@ Partial Public Class CPeriod
         Dim sProcName As String = String.Empty
         Try
             Call TestPC(-100, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.TICK, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.VOLUME, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.RANGE, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.threelinebreak, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.minutely, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.daily, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.weekly, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.monthly, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.quarterly, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.yearly, nNumTests, nNumFailed)
-            Call TestPC(enuPeriodicity.ALL, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodTicks, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodVolume, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodRange, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodThreeLineBreak, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodMinutes, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodDaily, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodWeekly, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodMonthly, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodQuarterly, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodYearly, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodAll, nNumTests, nNumFailed)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sProcName)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -2209,17 +2209,17 @@ Partial Public Class CPeriod
         ' weekly alone is reset to 1 above 15, and every unlisted periodicity, including monthly,
         ' quarterly and yearly, gets 1.
         Select Case nPeriodicity
-            Case enuPeriodicity.TICK
-            Case enuPeriodicity.minutely
-            Case enuPeriodicity.VOLUME
-            Case enuPeriodicity.RANGE
-            Case enuPeriodicity.threelinebreak
-            Case enuPeriodicity.RENKO
-            Case enuPeriodicity.percentagereversal
-            Case enuPeriodicity.POINTANDFIGURE
-            Case enuPeriodicity.HeikinAshi
-            Case enuPeriodicity.daily
-            Case enuPeriodicity.weekly
+            Case enuPeriodicity.enuPeriodTicks
+            Case enuPeriodicity.enuPeriodMinutes
+            Case enuPeriodicity.enuPeriodVolume
+            Case enuPeriodicity.enuPeriodRange
+            Case enuPeriodicity.enuPeriodThreeLineBreak
+            Case enuPeriodicity.enuPeriodRenko
+            Case enuPeriodicity.enuPeriodKagi
+            Case enuPeriodicity.enuPeriodPointAndFigure
+            Case enuPeriodicity.enuPeriodHeikinAshi
+            Case enuPeriodicity.enuPeriodDaily
+            Case enuPeriodicity.enuPeriodWeekly
                 If nCompression > 15 Then nCompression = 1
             Case Else
                 nCompression = 1
@@ -2302,10 +2302,10 @@ Partial Public Class CPeriod
                 If nPos < mainDescr.Length Then
                     Select Case mainDescr(nPos)
                         Case "P"c, "p"c, "S"c, "s"c
-                            nParamUnit = enuPriceUnit.value
+                            nParamUnit = enuPriceUnit.enuPriceUnitNone
                             nPos += 1
                         Case "A"c, "a"c
-                            nParamUnit = enuPriceUnit.atr
+                            nParamUnit = enuPriceUnit.enuPriceUnitATR
                             ' For ATR, the period count is read between the next "(" and ")". In
                             ' "2.5ATR(14)" that is "14", and nPos moves onto the ")" so the ";"
                             ' search starts after it. Text without both brackets raises an
@@ -2315,10 +2315,10 @@ Partial Public Class CPeriod
                             nATRPeriods = CInt(mainDescr.Substring(nPos1 + 1, nPos2 - nPos1 - 1))
                             nPos = nPos2
                         Case "%"c
-                            nParamUnit = enuPriceUnit.percent
+                            nParamUnit = enuPriceUnit.enuPriceUnitPercent
                             nPos += 1
                         Case Else
-                            nParamUnit = enuPriceUnit.value
+                            nParamUnit = enuPriceUnit.enuPriceUnitNone
                             nPos += 1
                     End Select
                 Else
@@ -2357,7 +2357,7 @@ Partial Public Class CPeriod
                 ' is the base. "3LINE BREAK - DAILY" gives "3LINE BREAK" and "DAILY".
                 sBaseDescription = sDescription.Substring(nPos + 1).Trim
                 nPos = 0
-                nParamUnit = enuPriceUnit.value
+                nParamUnit = enuPriceUnit.enuPriceUnitNone
                 ' A first character that is not a digit is consumed as a unit marker. "A" means
                 ' ATR, "%" means percent, and anything else leaves the value unit. The number is
                 ' then read from the next character on.
@@ -2365,9 +2365,9 @@ Partial Public Class CPeriod
                     nPos += 1
                     Select Case sDescription(0)
                         Case "A"c, "a"c
-                            nParamUnit = enuPriceUnit.atr
+                            nParamUnit = enuPriceUnit.enuPriceUnitATR
                         Case "%"c
-                            nParamUnit = enuPriceUnit.percent
+                            nParamUnit = enuPriceUnit.enuPriceUnitPercent
                     End Select
                 End If
                 ' Extract parameter value

@@ -20,6 +20,21 @@ Partial Public Class CPlotTemplate
     Private msProgName As String
     Private mnSubProgId As Integer
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal nType As enuPlotType)
+        mnType = nType
+    End Sub
+
+    Public Sub New(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As IZalviRo, ByVal sProgID As String)
+        Initialize(nPlotArea, nType, oPlottable, sProgID)
+    End Sub
+
+    Public Sub New(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As IZalviRo, ByVal sProgID As String, ByVal nSubProgId As Integer)
+        Initialize(nPlotArea, nType, oPlottable, sProgID, nSubProgId)
+    End Sub
+
     Public Sub Initialize(ByVal nPlotArea As enuPCDChartZone, ByVal nType As enuPlotType, ByVal oPlottable As IZalviRo, ByVal sProgID As String)
 
         Dim sNativeError As String = String.Empty ' Stacktrace on native exception

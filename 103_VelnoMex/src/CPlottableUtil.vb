@@ -64,7 +64,7 @@ Public Class CPlottableUtil
                 ' unchanged. The current type of each index decides whether text or a number is
                 ' read, so it must match the type used when the value was saved.
                 For iParam = 0 To oPlottable.NumParameters - 1
-                    If oPlottable.ParameterType(iParam) = enuParamType.Text Then
+                    If oPlottable.ParameterType(iParam) = enuParamType.enuParamTypeString Then
                         oPlottable.ParameterValueString(iParam) = oIni.LoadData(sSection, "Param_" & iParam, oPlottable.ParameterValueString(iParam))
                     Else
                         oPlottable.ParameterValue(iParam) = oIni.LoadData(sSection, "Param_" & iParam, oPlottable.ParameterValue(iParam))
@@ -126,7 +126,7 @@ Public Class CPlottableUtil
 
             If (bSaveParameters) Then
                 For iParam = 0 To oPlottable.NumParameters - 1
-                    If oPlottable.ParameterType(iParam) = enuParamType.Text Then
+                    If oPlottable.ParameterType(iParam) = enuParamType.enuParamTypeString Then
                         oIni.SaveData(sSection, "Param_" & iParam, oPlottable.ParameterValueString(iParam))
                     Else
                         oIni.SaveData(sSection, "Param_" & iParam, oPlottable.ParameterValue(iParam))

@@ -347,7 +347,7 @@ Public MustInherit Class CPrivoTraMethodBase
 
             If mfrmUI Is Nothing Then Exit Sub
             If bAutoPlay = True Then
-                If goGlobals.Mode = enuMode.Simulation Then
+                If goGlobals.Mode = enuMode.SIMULATION_MODE Then
                     '  Auto play only trades when auto trading in simulation is enabled
                     If mfrmUI.chkEnableAutoSIM.Checked = False Then Exit Sub
                 Else
@@ -627,7 +627,7 @@ Public MustInherit Class CPrivoTraMethodBase
 
                             '  Positions already open through current throttle
                             For Each oPos In oPositionManager.Positions
-                                If oPos.SymbolType = enuSymbolType.EQ Then
+                                If oPos.SymbolType = enuSymbolType.enuSymbolTypeStock Then
                                     dTotalPercentSpent += CSng(Math.Abs(oPos.LastPrice * oPos.CloseableQuantity))
                                 Else
                                     dTotalPercentSpent += CSng(Math.Abs(oPos.Margin * oPos.CloseableQuantity))
@@ -694,7 +694,7 @@ Public MustInherit Class CPrivoTraMethodBase
                             Else
                                 oNewPlanTemplate = goBrokerManager.TradePlanManager.TradePlanTemplate(sTradePlan)
                             End If
-                            If oNewPlanTemplate Is Nothing = False Then bOptions = oNewPlanTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.Contract
+                            If oNewPlanTemplate Is Nothing = False Then bOptions = oNewPlanTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.enuStocksFutures
                         End If
 
                         ' Options are priced and sized by the trade's margin instead of the last
@@ -706,7 +706,7 @@ Public MustInherit Class CPrivoTraMethodBase
                         dLastMargin = 0
                         ' Futures are sized by margin too, but keep the last close as the order
                         ' price.
-                        If bOptions OrElse oSymbol.nSymbolType = enuSymbolType.FU Then
+                        If bOptions OrElse oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
                             dQtyPercent = oTrade.dMargin
                         Else
                             dQtyPercent = dLastClose
@@ -727,7 +727,7 @@ Public MustInherit Class CPrivoTraMethodBase
                             sDebugText &= If(NumTabs() > 1, TabName(nCurTabID) & ": ", "") & "Trade on: " & oSymbol.sSymbol & " Not submitted.  Would result in total investment of over 100% of Equity." & vbCrLf
                         ElseIf dTotalPercentSpent + dLastMargin <= dMaxPercentToInvest Then
                             '  Add to the trades to open
-                            If dQty <> 0 AndAlso oSymbol.nSymbolType <> enuSymbolType.SecurityFuture Then
+                            If dQty <> 0 AndAlso oSymbol.nSymbolType <> enuSymbolType.enuSymbolTypeFuture Then
                                 ' Only nonzero quantities that are not SecurityFuture are queued
                                 ' and charged to the budget. A zero last close gives quantity 0,
                                 ' and the symbol is skipped without a debug line.
@@ -882,7 +882,7 @@ Public MustInherit Class CPrivoTraMethodBase
         Dim oPeriodPC As INSTradePeriodPC = goTradePeriodMgr(nPeriodicity, nCompression)
         dtTradeDate = oPeriodPC.MakeTradeDate(dOTNow)
         ' In simulation, a time that MakeTradeDate does not leave unchanged never switches.
-        If goGlobals.Mode = enuMode.Simulation AndAlso dtTradeDate <> dOTNow Then
+        If goGlobals.Mode = enuMode.SIMULATION_MODE AndAlso dtTradeDate <> dOTNow Then
             Log(sPrototype & "; " & dtTradeDate & ": dDate <> dOTNow")
             Return False
         End If
@@ -906,9 +906,9 @@ Public MustInherit Class CPrivoTraMethodBase
     Private Function SwitchingTime_DayOfWeek(ByVal dOTNow As Date, ByVal nSwitchingPeriodicity As enuPeriodicity, ByVal nSwitchingCompression As Short, ByVal nSwitchingDayOfWeek As DayOfWeek) As Boolean
         Dim sPrototype As String = "Throttle-SwitchingTime(" & dOTNow & ", " & nSwitchingPeriodicity.ToString & ", " & nSwitchingCompression & ", " & nSwitchingDayOfWeek.ToString & ")"
         ' If Weekly or Monthly Switching, Is This the First Day of the Month/Week? If so, switch.
-        If nSwitchingPeriodicity = enuPeriodicity.WEEKLY Then
+        If nSwitchingPeriodicity = enuPeriodicity.enuPeriodWeekly Then
             ' Fires on the switching weekday, or on the day after it when that day was a holiday.
-            If dOTNow.DayOfWeek <> nSwitchingDayOfWeek AndAlso (dOTNow.AddDays(-1).DayOfWeek <> nSwitchingDayOfWeek OrElse goTradePeriodMgr(enuPeriodicity.DAILY, 1).IsHoliday(dOTNow.AddDays(-1)) = False) Then Exit Function
+            If dOTNow.DayOfWeek <> nSwitchingDayOfWeek AndAlso (dOTNow.AddDays(-1).DayOfWeek <> nSwitchingDayOfWeek OrElse goTradePeriodMgr(enuPeriodicity.enuPeriodDaily, 1).IsHoliday(dOTNow.AddDays(-1)) = False) Then Exit Function
 
             If nSwitchingCompression > 1 Then
                 Dim dSomeMondayUsedToCalcSwitchingWeeks As Date = mdStartDate
@@ -920,9 +920,9 @@ Public MustInherit Class CPrivoTraMethodBase
             End If
             Log(sPrototype & "; Reached " & nSwitchingCompression & "-Week Switching Interval (" & nSwitchingDayOfWeek.ToString & ")")
             Return True
-        ElseIf nSwitchingPeriodicity = enuPeriodicity.MONTHLY And nSwitchingCompression = 1 Then
+        ElseIf nSwitchingPeriodicity = enuPeriodicity.enuPeriodMonthly And nSwitchingCompression = 1 Then
             'Monthly or Mid-Monthly
-            If (dOTNow.Day > 7 OrElse dOTNow.DayOfWeek <> nSwitchingDayOfWeek) AndAlso (dOTNow.AddDays(-1).Day > 7 OrElse dOTNow.AddDays(-1).DayOfWeek <> nSwitchingDayOfWeek OrElse goTradePeriodMgr(enuPeriodicity.DAILY, 1).IsHoliday(dOTNow.AddDays(-1)) = False) Then Exit Function
+            If (dOTNow.Day > 7 OrElse dOTNow.DayOfWeek <> nSwitchingDayOfWeek) AndAlso (dOTNow.AddDays(-1).Day > 7 OrElse dOTNow.AddDays(-1).DayOfWeek <> nSwitchingDayOfWeek OrElse goTradePeriodMgr(enuPeriodicity.enuPeriodDaily, 1).IsHoliday(dOTNow.AddDays(-1)) = False) Then Exit Function
             ' Fires on the first switching weekday of the month (day 1 to 7), or on the day after
             ' it when that day was a holiday. Only a compression of 1 is handled.
             Log(sPrototype & "; Reached Monthly Switching Interval (" & nSwitchingDayOfWeek.ToString & ")")
@@ -1069,7 +1069,7 @@ Public MustInherit Class CPrivoTraMethodBase
 
         If bOptions = True Then
             If nQuantity < 100 Then nQuantity = 100
-        ElseIf tSymbol.nSymbolType = enuSymbolType.FU Then
+        ElseIf tSymbol.nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
             Dim dp As ZenveLor.CNSDPBase = moDataManager.GetDP(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, goGlobals.MainPeriodicity, goGlobals.MainCompression)
             If dp Is Nothing = False AndAlso dp.ProfitData Is Nothing = False AndAlso dp.ProfitData.LotSize > 0 Then
                 ' Futures round down to whole lots. 537 with lot size 100 gives 500, and less than
@@ -1160,7 +1160,7 @@ Public MustInherit Class CPrivoTraMethodBase
 
         moOTUtility.GetCurrentPC(nPeriodicity, nCompression)
 
-        If goGlobals.Mode = enuMode.Simulation Then
+        If goGlobals.Mode = enuMode.SIMULATION_MODE Then
             ' A cached result skips both data loading and calculation.
             If mlistMeasurements.ContainsKey(sUniqueKey) Then
                 pmr = mlistMeasurements(sUniqueKey)
@@ -1204,7 +1204,8 @@ Public MustInherit Class CPrivoTraMethodBase
                 Next
 
                 ReDim pmr(oDPBase.NumRec - 1), eFilter(oDPBase.NumRec - 1)
-                If oInd.GetEntryFilterData(oDPBase, moOTUtility.IndicatorLib, pmr, eFilter) = False Then
+                Dim bSeperateArrays As Boolean
+                If oInd.GetEntryFilterData(oDPBase, moOTUtility.IndicatorLib, pmr, eFilter, bSeperateArrays) = False Then
                     sErrorMsg = "Indicator calculation failed (" & sVBAIndicator & ")"
                     Return False
                 End If
@@ -1213,7 +1214,7 @@ Public MustInherit Class CPrivoTraMethodBase
                 oInd.Dispose()
             End Try
 
-            If goGlobals.Mode = enuMode.Simulation Then
+            If goGlobals.Mode = enuMode.SIMULATION_MODE Then
                 mlistDPs.Add(sUniqueKey, oDPBase)
                 mlistMeasurements.Add(sUniqueKey, pmr)
             End If
@@ -1321,7 +1322,7 @@ Public MustInherit Class CPrivoTraMethodBase
         If Not oActiveSymbols Is Nothing Then
             For Each oSymbol In oActiveSymbols
                 ' Group entries are left out.
-                If oSymbol.nSymbolType <> ZenveLor.enuSymbolType.GR Then _
+                If oSymbol.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeGroup Then _
                     oRetVal.Add(oSymbol)
             Next
         End If
@@ -1345,7 +1346,7 @@ Public MustInherit Class CPrivoTraMethodBase
         Dim oSymbol As ZenveLor.tSymbol
         If Not oActiveSymbols Is Nothing Then
             For Each oSymbol In oActiveSymbols
-                If oSymbol.nSymbolType = ZenveLor.enuSymbolType.GR Then _
+                If oSymbol.nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeGroup Then _
                     oRetVal.Add(oSymbol)
             Next
         End If
@@ -1373,7 +1374,7 @@ Public MustInherit Class CPrivoTraMethodBase
                 ' space. "Tech" matches "Tech Large" but not "Technology". The prefix test is
                 ' case-sensitive.
                 If StrComp(oSymbol.sGroup, sGroup, CompareMethod.Text) = 0 OrElse oSymbol.sGroup.StartsWith(sGroup & " ") Then _
-                    If oSymbol.nSymbolType <> ZenveLor.enuSymbolType.GR Then _
+                    If oSymbol.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeGroup Then _
                         oRetVal.Add(oSymbol)
             Next
         End If

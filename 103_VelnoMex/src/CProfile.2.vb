@@ -5,7 +5,6 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor
 
 ''' <exclude/>
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")>
 Partial Public Class CProfile
     Implements IDisposable
     Implements IWorld
@@ -59,24 +58,24 @@ Partial Public Class CProfile
                 Else
                     Select Case mnUpdatePeriodicity
 
-                        Case enuPeriodicity.Day
+                        Case enuPeriodicity.enuPeriodDaily
                             'daily - just return a day
                             BTMaxPeriodLength = 1
 
-                        Case enuPeriodicity.Week
+                        Case enuPeriodicity.enuPeriodWeekly
                             'weekly - just return a week
                             BTMaxPeriodLength = 7
 
-                        Case enuPeriodicity.Month
+                        Case enuPeriodicity.enuPeriodMonthly
                             BTMaxPeriodLength = 31
 
-                        Case enuPeriodicity.Quarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             BTMaxPeriodLength = 92
 
-                        Case enuPeriodicity.Year
+                        Case enuPeriodicity.enuPeriodYearly
                             BTMaxPeriodLength = 366
 
-                        Case enuPeriodicity.Minute
+                        Case enuPeriodicity.enuPeriodMinutes
                             'minute trading uses compression
                             BTMaxPeriodLength = mnUpdateCompression
 
@@ -275,7 +274,7 @@ Partial Public Class CProfile
         End Set
     End Property
 
-    Public Property AnalyzeFormingBars() As Boolean
+    Public Property AnalyzeFormingBars() As Boolean Implements IWorld.AnalyzeFormingBars
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -290,7 +289,7 @@ Partial Public Class CProfile
         End Set
     End Property
 
-    Public Property AnalyzePriorBarCompletion() As Boolean
+    Public Property AnalyzePriorBarCompletion() As Boolean Implements IWorld.AnalyzePriorToCompletion
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -305,7 +304,7 @@ Partial Public Class CProfile
         End Set
     End Property
 
-    Public Property LongSignalColor() As Integer
+    Public Property LongSignalColor() As Integer Implements IWorld.LongSignalColor
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -319,7 +318,7 @@ Partial Public Class CProfile
             mnLongSignalColor = nLongSignalColor
         End Set
     End Property
-    Public Property ShortSignalColor() As Integer
+    Public Property ShortSignalColor() As Integer Implements IWorld.ShortSignalColor
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -395,14 +394,14 @@ Partial Public Class CProfile
             msSymbolType = moIni.LoadData(PROFILE_SECT_DESC, PROFILE_ITEM_TYPE, "Stocks")
             Select Case msSymbolType
                 Case "Stocks"
-                    mnProfileType = enuProfileType.Stocks
-                    mnSymbolType = enuSymbolType.Stock
+                    mnProfileType = enuProfileType.enuStocks
+                    mnSymbolType = enuSymbolType.enuSymbolTypeStock
                 Case "Futures"
-                    mnProfileType = enuProfileType.Futures
-                    mnSymbolType = enuSymbolType.Futures
+                    mnProfileType = enuProfileType.enuFutures
+                    mnSymbolType = enuSymbolType.enuSymbolTypeFuture
                 Case "Funds"
-                    mnProfileType = enuProfileType.Funds
-                    mnSymbolType = enuSymbolType.Fund
+                    mnProfileType = enuProfileType.enuFunds
+                    mnSymbolType = enuSymbolType.enuSymbolTypeFund
                 ' An unknown type clears the name and database and resets the types to Stocks. It
                 ' then returns without loading the mode, scope or settings.
                 Case Else
@@ -410,8 +409,8 @@ Partial Public Class CProfile
                     msSymbolType = ""
                     msProfileName = ""
                     msProfileDatabase = ""
-                    mnProfileType = enuProfileType.Stocks
-                    mnSymbolType = enuSymbolType.Stock
+                    mnProfileType = enuProfileType.enuStocks
+                    mnSymbolType = enuSymbolType.enuSymbolTypeStock
                     Exit Sub
             End Select
 
@@ -421,16 +420,16 @@ Partial Public Class CProfile
             ' value falls back to EOD without a message.
             Select Case UCase$(sProfileMode)
                 Case "RT"
-                    mnProfileMode = enuProfileMode.RT
+                    mnProfileMode = enuProfileMode.enuRT
                 Case "EOD"
-                    mnProfileMode = enuProfileMode.EOD
+                    mnProfileMode = enuProfileMode.enuEOD
                 Case "TEST"
-                    mnProfileMode = enuProfileMode.Test
+                    mnProfileMode = enuProfileMode.enuTest
                 Case Else
                     'shouldn't get here!
                     'Bug 3329 - but it does. This only comes up when the user
                     'clicks the Demo buttons, not for any other account type....
-                    mnProfileMode = enuProfileMode.EOD
+                    mnProfileMode = enuProfileMode.enuEOD
             End Select
 
             'Determine if the profile is for a global account
@@ -463,7 +462,7 @@ Partial Public Class CProfile
             msProfileName = ""
             msProfileDatabase = ""
 
-            mnProfileType = enuProfileType.Stocks
+            mnProfileType = enuProfileType.enuStocks
 
             Throw New CException("Profile Initialization Error", ex)
 

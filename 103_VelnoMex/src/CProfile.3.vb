@@ -3,7 +3,6 @@ Imports ZenveLor
 Imports System.Collections.Generic
 Imports DAO
 
-<Microsoft.VisualBasic.ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> _
 Partial Public Class CProfile
     Implements IDisposable, IWorld
 #Region "Load Periods"
@@ -34,16 +33,16 @@ Partial Public Class CProfile
                     Dim tp As New CPeriod
 
                     If i = 1 Then
-                        tp.Initialize(enuPeriodicity.enuPeriodicityDay, 1, enuPeriodicity.enuPeriodicityDay, 1, "")
+                        tp.Initialize(enuPeriodicity.enuPeriodDaily, 1, enuPeriodicity.enuPeriodDaily, 1, "")
                         tp.MinRecs = LIMITBARSDAILYDEFAULT
                         goGlobals.LimitBarsDaily = LIMITBARSDAILYDEFAULT
                         tp.Analyze = True
                     ElseIf i = 2 Then
-                        tp.Initialize(enuPeriodicity.enuPeriodicityMin, 1, enuPeriodicity.enuPeriodicityMin, 1, "")
+                        tp.Initialize(enuPeriodicity.enuPeriodMinutes, 1, enuPeriodicity.enuPeriodMinutes, 1, "")
                         tp.MinRecs = 100
                         tp.Analyze = False
                     Else
-                        tp.Initialize(enuPeriodicity.enuPeriodicityMin, 4, enuPeriodicity.enuPeriodicityMin, 4, "")
+                        tp.Initialize(enuPeriodicity.enuPeriodMinutes, 4, enuPeriodicity.enuPeriodMinutes, 4, "")
                         tp.MinRecs = 25
                         tp.Analyze = False
                     End If
@@ -87,7 +86,7 @@ Partial Public Class CProfile
                     rs.MoveNext()
                 Loop
 
-                If (ProfileMode = enuProfileMode.ProfileModeDefault) Then
+                If (ProfileMode = enuProfileMode.enuEOD) Then
                     goGlobals.LimitBarsDaily = CalculateLimitBarDaily()
                 Else
                     goGlobals.LimitBarsDaily = 1
@@ -172,8 +171,8 @@ Partial Public Class CProfile
                         ' A period that is not time based and has no base periodicity counts as
                         ' tick 1 here. It therefore ranks as the finest base instead of being
                         ' skipped.
-                        If nCurrPeriodicity = enuPeriodicity.enuPeriodicityNone Then
-                            nCurrPeriodicity = enuPeriodicity.enuPeriodicityTick
+                        If nCurrPeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                            nCurrPeriodicity = enuPeriodicity.enuPeriodTicks
                             nCurrCompression = 1
                         End If
                     End If

@@ -2,10 +2,9 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor
 
 
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> _
 Partial Public Class CProfile
     Implements ZenveLor.IWorld
-    Public Sub SaveGroupTraderSettings(ByVal bETF As Boolean, ByRef tSettings As ZenveLor.TypeGroupTraderSettings)
+    Public Sub SaveGroupTraderSettings(ByVal bETF As Boolean, ByRef tSettings As ZenveLor.TypeGroupTraderSettings) Implements IWorld.SaveGroupTraderSettings
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -54,7 +53,7 @@ Partial Public Class CProfile
         End Try
     End Sub
 
-    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nMinPeriodicity As ZenveLor.enuPeriodicity, ByVal nMinCompression As Short, ByRef tSettings As ZenveLor.TypeAnalyzeSettings) As Boolean
+    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nMinPeriodicity As ZenveLor.enuPeriodicity, ByVal nMinCompression As Short, ByRef tSettings As ZenveLor.TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -144,7 +143,7 @@ Partial Public Class CProfile
         End Try
     End Sub
 
-    Public Function GetAllSymbols(ByRef atSymbols() As ZenveLor.tSymbol) As Integer
+    Public Function GetAllSymbols(ByRef atSymbols() As ZenveLor.tSymbol) As Integer Implements IWorld.GetAllSymbols
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -159,7 +158,7 @@ Partial Public Class CProfile
 
     End Function
 
-    Public Function GetAllGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer
+    Public Function GetAllGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer Implements IWorld.GetAllGroups
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -172,7 +171,7 @@ Partial Public Class CProfile
         End Try
     End Function
 
-    Public Function GetMainFocusListGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer
+    Public Function GetMainFocusListGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer Implements IWorld.GetMainFocusListGroups
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -185,7 +184,7 @@ Partial Public Class CProfile
 
         End Try
     End Function
-    Public Function GetSecondFocusListGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer
+    Public Function GetSecondFocusListGroups(ByRef atGroups() As ZenveLor.tSymbol) As Integer Implements IWorld.GetSecondFocusListGroups
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -198,7 +197,7 @@ Partial Public Class CProfile
         End Try
     End Function
 
-    Public Function GetMySymbols(ByRef atSymbols() As ZenveLor.tSymbol) As Integer
+    Public Function GetMySymbols(ByRef atSymbols() As ZenveLor.tSymbol) As Integer Implements IWorld.GetMySymbols
 
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -304,7 +303,7 @@ Partial Public Class CProfile
 
             ' This must come after the vote update above, because CalculateLimitBarDaily reads
             ' every vote's MinRecs.
-            If ProfileMode = enuProfileMode.eSingle Then
+            If ProfileMode = enuProfileMode.enuEOD Then
                 goGlobals.LimitBarsDaily = CalculateLimitBarDaily        'fixed daily dataset size
             Else
                 goGlobals.LimitBarsDaily = 1
@@ -383,7 +382,7 @@ Partial Public Class CProfile
 
         Try
             ValidateNumberOfBarsLoaded = False         'init default
-            If ProfileMode = enuProfileMode.eSingle Then
+            If ProfileMode = enuProfileMode.enuEOD Then
                 nNumRecs = goGlobals.LimitBarsDaily         'default
                 ' Falls back to LimitBarsDaily when the minimum timeframe has no vote period.
                 If PeriodExists(mnMinPeriodicity, mnMinCompression) Then
@@ -443,7 +442,7 @@ Partial Public Class CProfile
             nSize = moIni.LoadData("Timeframes", "NumTimeframes", 0)
             For nCnt = 0 To nSize - 1
               ' A missing entry defaults to daily, compression 1 and LIMITBARSDAILYDEFAULT bars.
-              nPeriodicity = moIni.LoadData("Timeframes", "Periodicity_" & nCnt, enuPeriodicity.ePeriodDaily)
+              nPeriodicity = moIni.LoadData("Timeframes", "Periodicity_" & nCnt, enuPeriodicity.enuPeriodDaily)
               nCompression = moIni.LoadData("Timeframes", "Compression_" & nCnt, 1)
               nBars = moIni.LoadData("Timeframes", "BarsLoaded_" & nCnt, LIMITBARSDAILYDEFAULT)
               If ValidateNumberOfBarsLoadedEx(nPeriodicity, nCompression, nBars, mtSettings, nNumRecsAdjusted) Then
@@ -509,15 +508,15 @@ Partial Public Class CProfile
         CalculateLimitBarDaily = 1        'never less than 1 to prevent crash
         For nCnt = 0 To goVote.NumPeriods - 1
             Select Case goVote(nCnt).Periodicity
-                Case enuPeriodicity.ePeriodDaily
+                Case enuPeriodicity.enuPeriodDaily
                     sngTemp = 1.0! * goVote(nCnt).Compression
-                Case enuPeriodicity.ePeriodWeekly
+                Case enuPeriodicity.enuPeriodWeekly
                     sngTemp = 5.0! * goVote(nCnt).Compression
-                Case enuPeriodicity.ePeriodMonthly
+                Case enuPeriodicity.enuPeriodMonthly
                     sngTemp = 22.0! * goVote(nCnt).Compression
-                Case enuPeriodicity.ePeriodQuarterly
+                Case enuPeriodicity.enuPeriodQuarterly
                     sngTemp = 65.0! * goVote(nCnt).Compression
-                Case enuPeriodicity.ePeriodYearly
+                Case enuPeriodicity.enuPeriodYearly
                     sngTemp = 260.0! * goVote(nCnt).Compression
                 Case -6 To -1
                     sngTemp = 1.0!	  'handled by intraday amounts (get all the data available)

@@ -1,7 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports dao
 Imports ZenveLor
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> _
 Partial Public Class CProfile
     Implements ZenveLor.IWorld
     Implements IDisposable
@@ -95,7 +94,7 @@ Partial Public Class CProfile
 
             ' Covers every power table from 0 to fMaxPatternPower inclusive, so each table gets a
             ' row that later updates can hit.
-            For nPatternPower = 0 To enuPatternPower.fMaxPatternPower
+            For nPatternPower = 0 To enuPatternPower.enuPatternPower5
                 sTable = PAT_STATS_TABLE & nPatternPower
                 sSQL = "Select * From [" & SQLFixup(sTable) & "] " & _
                         "Where [Symbol] = '" & SQLFixup(oDP.Symbol) & "' AND " & _
@@ -117,8 +116,8 @@ Partial Public Class CProfile
 
                     ' New rows start as "no pattern" with no direction until UpdatePatternStats
                     ' fills them in.
-                    rs.Fields("STR").Value = enuPatternPower.fNoPattern
-                    rs.Fields("PD").Value = enuPatternDirection.fNotApplicable
+                    rs.Fields("STR").Value = enuPatternPower.enuPatternPowerOff
+                    rs.Fields("PD").Value = enuPatternDirection.enuNone
 
                     rs.Update(, False)
                 End If
@@ -166,7 +165,7 @@ Partial Public Class CProfile
             Dim sTable As String
             Dim sSQL As String
 
-            For nPatternPower = 0 To enuPatternPower.fMaxPatternPower
+            For nPatternPower = 0 To enuPatternPower.enuPatternPower5
                 sTable = PAT_STATS_TABLE & nPatternPower
                 ' There is no periodicity or compression filter, so rows for every periodicity and
                 ' compression of the symbol are removed.

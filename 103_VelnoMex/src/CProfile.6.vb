@@ -6,7 +6,6 @@ Imports ZenveLor
 Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> _
 Partial Public Class CProfile
 	Implements IDisposable
 	Implements ZenveLor.IWorld
@@ -460,7 +459,7 @@ Partial Public Class CProfile
 				anParameterType(nIndex) = CInt(GetXMLValue(nodes(nIndex), "@type"))
 				' For a string parameter only the string slot is filled and the single stays 0.
 				' Otherwise the string slot stays Nothing.
-				If anParameterType(nIndex) = enuParamType.PARAMTYPE_STRING Then
+				If anParameterType(nIndex) = enuParamType.enuParamTypeString Then
 					asParameterString(nIndex) = GetXMLValue(nodes(nIndex), "@value")
 				Else
 					afParameterSingle(nIndex) = Single.Parse(GetXMLValue(nodes(nIndex), "@value"))
@@ -498,7 +497,7 @@ Partial Public Class CProfile
 				' at least oIndicator.NumParameters entries. The indicator is changed in place and
 				' the same instance is returned.
 				For nPIndex = 0 To oIndicator.NumParameters - 1
-					If anParameterType(nPIndex) = enuParamType.PARAMTYPE_STRING Then
+					If anParameterType(nPIndex) = enuParamType.enuParamTypeString Then
 						oIndicator.ParameterValueString(nPIndex) = asParameterString(nPIndex)
 					Else
 						oIndicator.ParameterValue(nPIndex) = afParameterSingle(nPIndex)
@@ -528,7 +527,7 @@ Partial Public Class CProfile
 				' The type is written as its integer value, which the reader converts back with
 				' CInt.
 				.WriteAttributeString("type", CInt(anParameterType(nPIndex)).ToString())
-				If anParameterType(nPIndex) = enuParamType.PARAMTYPE_STRING Then
+				If anParameterType(nPIndex) = enuParamType.enuParamTypeString Then
 					.WriteAttributeString("value", asParameterString(nPIndex))
 				Else
 					' Single.ToString uses the current culture and Single.Parse on read does too,

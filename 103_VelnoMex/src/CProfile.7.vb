@@ -15,7 +15,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 
 
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> Partial Public Class CProfile
+Partial Public Class CProfile
     Implements IDisposable
     Implements IWorld
 
@@ -45,7 +45,7 @@ Imports System.Runtime.InteropServices
         Try
             ' Outputs are reset before any early exit so a ByRef caller never keeps stale values.
             sParameters = String.Empty
-            nBasePeriodicity = enuPeriodicity.ptINTRADAY
+            nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
             nBaseCompression = 1
 
             If goVote Is Nothing Then Exit Sub
@@ -61,8 +61,8 @@ Imports System.Runtime.InteropServices
 
             ' A base-tick period is reported as plain tick with compression 1, whatever
             ' compression the entry holds.
-            If oPeriod.BasePeriodicity = enuPeriodicity.ptBASETICK Then
-                nBasePeriodicity = enuPeriodicity.ptTICK
+            If oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                nBasePeriodicity = enuPeriodicity.enuPeriodTicks
                 nBaseCompression = 1
             Else
                 nBasePeriodicity = oPeriod.BasePeriodicity
@@ -103,7 +103,7 @@ Imports System.Runtime.InteropServices
             ' Without a data server a synthetic period is built with an intraday base, compression
             ' 1 and no parameters, so callers still get an object.
             If goIDataServer Is Nothing Then
-                Return New CPeriod(nPeriodicity, nCompression, enuPeriodicity.ptINTRADAY, 1, String.Empty)
+                Return New CPeriod(nPeriodicity, nCompression, enuPeriodicity.enuPeriodMinutes, 1, String.Empty)
             End If
 
             Dim oPeriod As CPeriod
@@ -247,7 +247,7 @@ Imports System.Runtime.InteropServices
         End Try
     End Sub
 
-    Public ReadOnly Property AnalysisComplete As Boolean
+    Public ReadOnly Property AnalysisComplete As Boolean Implements IWorld.AnalysisComplete
         Get
             Dim sEMsg As String = String.Empty
 
@@ -259,7 +259,7 @@ Imports System.Runtime.InteropServices
         End Get
     End Property
 
-    Public ReadOnly Property AnalysisQueueIsEmpty As Boolean
+    Public ReadOnly Property AnalysisQueueIsEmpty As Boolean Implements IWorld.AnalysisQueueIsEmpty
         Get
             Dim sEMsg As String = String.Empty
 

@@ -11,7 +11,7 @@ Imports ZenveLor
     ''' <summary>
     ''' Settings file that the setters write through. It is set to Nothing by Dispose.
     ''' </summary>
-    Public moIni As ZenveLor.VTIni
+    Public moIni As CIni
 
     ''' <summary>
     ''' Shared and writable, so a change affects every profile.
@@ -41,7 +41,7 @@ Imports ZenveLor
     ''' <summary>
     ''' Cleared, not released, by Dispose.
     ''' </summary>
-    Private mcolUpdateQueries As Dictionary(Of String, IQuery)
+    Private mcolUpdateQueries As Dictionary(Of String, DAO.QueryDef)
 
 
     Private moDSSSettings As CProfileDSSSettings
@@ -354,7 +354,7 @@ Imports ZenveLor
         End Set
 
     End Property
-    Public ReadOnly Property ProfileMode() As ZenveLor.enuProfileMode
+    Public ReadOnly Property ProfileMode() As ZenveLor.enuProfileMode Implements IWorld.ProfileMode
         Get
             Dim sREt As String = String.Empty
             Try
@@ -366,7 +366,7 @@ Imports ZenveLor
         End Get
     End Property
 
-    Public ReadOnly Property IsEODProfile() As Boolean
+    Public ReadOnly Property IsEODProfile() As Boolean Implements IWorld.IsEODProfile
         Get
             Dim sREt As String = String.Empty
             Try
@@ -379,7 +379,7 @@ Imports ZenveLor
         End Get
     End Property
 
-    Public ReadOnly Property IsRTProfile() As Boolean
+    Public ReadOnly Property IsRTProfile() As Boolean Implements IWorld.IsRTProfile
         Get
             Dim sREt As String = String.Empty
             Try
@@ -402,7 +402,7 @@ Imports ZenveLor
         End Get
     End Property
 
-    Public ReadOnly Property IsTestProfile() As Boolean
+    Public ReadOnly Property IsTestProfile() As Boolean Implements IWorld.IsTestProfile
         Get
             Dim sREt As String = String.Empty
             Try
@@ -468,7 +468,7 @@ Imports ZenveLor
     ''' <summary>
     ''' Returns the field without calling Initialize.
     ''' </summary>
-    Public ReadOnly Property MinPeriodicity() As ZenveLor.enuPeriodicity
+    Public ReadOnly Property MinPeriodicity() As ZenveLor.enuPeriodicity Implements IWorld.MinPeriodicity
         Get
             Dim sREt As String = String.Empty
             Try
@@ -482,7 +482,7 @@ Imports ZenveLor
     ''' <summary>
     ''' Returns the field without calling Initialize.
     ''' </summary>
-    Public ReadOnly Property MinCompression() As Short
+    Public ReadOnly Property MinCompression() As Short Implements IWorld.MinCompression
         Get
             Dim sREt As String = String.Empty
             Try

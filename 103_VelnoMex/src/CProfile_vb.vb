@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports ZenveLor
 
-<ComClass("20E820BB-4F84-4A07-AC52-B67B43AF8533", "834F190F-B62B-4F17-AEB9-07FB46544028")> _
 Partial Public Class CProfile
   Implements IDisposable, IWorld
 
@@ -264,7 +263,7 @@ Partial Public Class CProfile
         dBTEnd = dMarketDate
       End If
 
-      oTP_Update = goTradePeriodMgr.GetReference(oTP.Symbol, oTP.Country, oTP.Exchange, nUpdatePeriodicity, nUpdateCompression, enuNSTimeZone.None, Nothing)
+      oTP_Update = goTradePeriodMgr.GetReference(oTP.Symbol, oTP.Country, oTP.Exchange, nUpdatePeriodicity, nUpdateCompression, enuNSTimeZone.enuTZSystem, Nothing)
       dBTEnd = oTP_Update.MakeTradeDate(dBTEnd)
       CalculateBTEndDate = dBTEnd
 
@@ -328,10 +327,10 @@ Partial Public Class CProfile
     Try
       Dim bTemp As Date
 
-      mtSettings.nPass = enuNeuralNetworkPass.Pass_0
+      mtSettings.nPass = enuNeuralNetworkPass.enuAnalyze
       mtSettings.bOptimized = False
       mtSettings.dLastOptimized = #1/1/1998#
-      mtSettings.nAnalyzedStrategies = enuAnalyzedStrategies.BestStrategyOnly
+      mtSettings.nAnalyzedStrategies = enuAnalyzedStrategies.enuSpecified
 
       mtSettings.bFixedMarketDate = moIni.LoadData("Time Periods", "FixedMarketDate", False)
       If mtSettings.bFixedMarketDate Then
@@ -368,7 +367,7 @@ Partial Public Class CProfile
         mtSettings.dFTFixedStartDate = mtSettings.dFTFixedEndDate
         mtSettings.dFTFixedEndDate = bTemp
       End If
-      mnUpdatePeriodicity = CType(moIni.LoadData("Time Periods", "UpdatePeriodicity", enuPeriodicity.Daily), enuPeriodicity)
+      mnUpdatePeriodicity = CType(moIni.LoadData("Time Periods", "UpdatePeriodicity", enuPeriodicity.enuPeriodDaily), enuPeriodicity)
       mnUpdateCompression = moIni.LoadData("Time Periods", "UpdateCompression", CShort(1))
       ' Update periodicity lives both in members and in mtSettings, so both copies must be set
       ' together.
@@ -376,7 +375,7 @@ Partial Public Class CProfile
       mtSettings.nUpdateCompression = mnUpdateCompression
       mtSettings.dBTEndDate = moIni.LoadData("Time Periods", "BTEndDate", #1/1/1998#)
 
-      mtSettings.tCommissions.nCalculationMethod = CType(moIni.LoadData("Profit Calculation", "CalculationMethod", enuCalculationMethod.UseOrderCommission), enuCalculationMethod)
+      mtSettings.tCommissions.nCalculationMethod = CType(moIni.LoadData("Profit Calculation", "CalculationMethod", enuCalculationMethod.enuCalculationMethodNet), enuCalculationMethod)
       mtSettings.tCommissions.fSlippage = moIni.LoadData("Profit Calculation", "Slippage", 0.02F)
       mtSettings.tCommissions.fEntryCommission = moIni.LoadData("Profit Calculation", "EntryCommission", 0.01F)
       mtSettings.tCommissions.fExitCommission = moIni.LoadData("Profit Calculation", "ExitCommission", 0.01F)
@@ -401,7 +400,7 @@ Partial Public Class CProfile
       mnSecondsPriorBarCompletion = moIni.LoadData("Analysis", "SecondsPriorBarCompletion", MAX_PROFILE_LEN)
       ' And binds tighter than Or, so the default is TradingMode, or Unknown with
       ' RunPortfolioSimulation. A value stored in the profile overrides it.
-      mbEnableDataForReports = moIni.LoadData("Analysis", "EnableDataForReports", mnProfileMode = enuProfileMode.TradingMode Or mnProfileMode = enuProfileMode.Unknown And RunPortfolioSimulation)
+      mbEnableDataForReports = moIni.LoadData("Analysis", "EnableDataForReports", mnProfileMode = enuProfileMode.enuRT Or mnProfileMode = enuProfileMode.enuInvalid And RunPortfolioSimulation)
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeException)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
@@ -447,7 +446,7 @@ Partial Public Class CProfile
   ''' defaults. tSettings is filled in place, so after a caught error the fields already assigned
   ''' keep their new values.
   ''' </summary>
-  Public Sub LoadGroupTraderSettings(ByVal bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings)
+  Public Sub LoadGroupTraderSettings(ByVal bETF As Boolean, ByRef tSettings As TypeGroupTraderSettings) Implements IWorld.LoadGroupTraderSettings
 
     Dim sNativeException As String = String.Empty
 
@@ -472,7 +471,7 @@ Partial Public Class CProfile
       tSettings.sSortField = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_SORTFIELD, sSortField)
       tSettings.nTopCharts = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_TOPCHARTS, 10)
       tSettings.nLoopBack = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_LOOPBACK, 15)
-      tSettings.nVotingMethod = CType(moIni.LoadData(sSection, PROFILE_VOTING_ITEM_METHOD, enuGroupVotingMethod.GroupPercent), enuGroupVotingMethod)
+      tSettings.nVotingMethod = CType(moIni.LoadData(sSection, PROFILE_VOTING_ITEM_METHOD, enuGroupVotingMethod.enuPercentage), enuGroupVotingMethod)
       tSettings.fPercentage = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_PERCENT, 0.4F)
       tSettings.bAnalyzeAll = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_ANALYZEALL, False)
       tSettings.bUseNewAndReinforced = moIni.LoadData(sSection, PROFILE_VOTING_ITEM_USENEW, True)

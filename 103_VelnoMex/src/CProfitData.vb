@@ -15,7 +15,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of CurrencyIndicator.
   'Property CurrencyIndicator
-  Public Property CurrencyIndicator() As enuGlobalCurrencyIndicator
+  Public Property CurrencyIndicator() As enuGlobalCurrencyIndicator Implements IProfitData.CurrencyIndicator
     Get
       Dim sNativeFunc As String = String.Empty
       Try
@@ -35,7 +35,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of DefaultMargin.
   'Property DefaultMargin
-  Public Property DefaultMargin() As Double
+  Public Property DefaultMargin() As Double Implements IProfitData.DefaultMargin
     Get
       DefaultMargin = mdDefaultMargin
     End Get
@@ -50,7 +50,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of DefaultExchangeRate.
   'Property DefaultExchangeRate
-  Public Property DefaultExchangeRate() As Double
+  Public Property DefaultExchangeRate() As Double Implements IProfitData.DefaultExchangeRate
     Get
       DefaultExchangeRate = mdDefaultExchangeRate
     End Get
@@ -65,7 +65,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of PriceFactor.
   'Property PriceFactor
-  Public Property PriceFactor() As Double
+  Public Property PriceFactor() As Double Implements IProfitData.PriceFactor
     Get
       PriceFactor = mdPriceFactor
     End Get
@@ -81,7 +81,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of LotSize.
   'Property LotSize
-  Public Property LotSize() As Double
+  Public Property LotSize() As Double Implements IProfitData.LotSize
     Get
       LotSize = mdLotSize
     End Get
@@ -96,7 +96,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of PriceAdjustment.
   'Property PriceAdjustment
-  Public ReadOnly Property PriceAdjustment() As Single
+  Public ReadOnly Property PriceAdjustment() As Single Implements IProfitData.PriceAdjustment
     Get
       PriceAdjustment = mfPriceAdjustment
     End Get
@@ -108,7 +108,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of Leverage.
   'Property Leverage
-  Public Property Leverage() As Double
+  Public Property Leverage() As Double Implements IProfitData.Leverage
     Get
       Dim sNativeFunc As String = String.Empty
       Try
@@ -128,7 +128,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of Pip.
   'Property Pip
-  Public Property Pip() As Double
+  Public Property Pip() As Double Implements IProfitData.Pip
     Get
       Pip = mdPip
     End Get
@@ -143,7 +143,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of Spread.
   'Property Spread
-  Public Property Spread() As Double
+  Public Property Spread() As Double Implements IProfitData.Spread
     Get
       Spread = mdSpread
     End Get
@@ -158,7 +158,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of SymbolType.
   'Property SymbolType
-  Public Property SymbolType() As enuSymbolType
+  Public Property SymbolType() As enuSymbolType Implements IProfitData.SymbolType
     Get
       SymbolType = mnSymbolType
     End Get
@@ -173,7 +173,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of Margin.
   'Property Margin
-  Public ReadOnly Property Margin() As Double
+  Public ReadOnly Property Margin() As Double Implements IProfitData.Margin
     Get
       ' A non-positive current margin, including one never calculated, falls back to
       ' DefaultMargin.
@@ -188,7 +188,7 @@ Public Class CProfitData
   ' Actual Margin
   '$DESCRIPTION$ Stores the value of IsMarginValid.
   'Property IsMarginValid
-  Public ReadOnly Property IsMarginValid() As Boolean
+  Public ReadOnly Property IsMarginValid() As Boolean Implements IProfitData.IsMarginValid
     Get
       ' This is true only once a positive current margin has been stored by Calculate, SetMargin
       ' or SetCalculatedFields. The default margin alone does not count.
@@ -206,7 +206,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of ExchangeRate.
   'Property ExchangeRate
-  Public ReadOnly Property ExchangeRate() As Double
+  Public ReadOnly Property ExchangeRate() As Double Implements IProfitData.ExchangeRate
     Get
       ' A non-positive current rate falls back to DefaultExchangeRate.
       If mdCurrentExchangeRate > 0 Then
@@ -223,7 +223,7 @@ Public Class CProfitData
 
   '$DESCRIPTION$ Stores the value of ExchangeRateUSDBase.
   'Property ExchangeRateUSDBase
-  Public ReadOnly Property ExchangeRateUSDBase() As Boolean
+  Public ReadOnly Property ExchangeRateUSDBase() As Boolean Implements IProfitData.ExchangeRateUSDBase
     Get
       ExchangeRateUSDBase = mbDPExchangeRateUSDBase
     End Get
@@ -270,7 +270,7 @@ Public Class CProfitData
     Try
       ' Only USD-priced forex pairs can be invalid. Each of margin and exchange rate needs a
       ' non-zero default or a non-empty series.
-      If (mnSymbolType = enuSymbolType.ForexPair) AndAlso (mnCurrencyIndicator = enuGlobalCurrencyIndicator.USDPriced) Then
+      If (mnSymbolType = enuSymbolType.enuSymbolTypeForex) AndAlso (mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyNotPresent) Then
         ' MarginDP must exist or DefaultMargin is valid.
         If ((mdDefaultMargin = 0) And (moDPMargin Is Nothing OrElse moDPMargin.NumRec = 0)) Then
           IsValid = False
@@ -312,14 +312,14 @@ Public Class CProfitData
       mdDefaultMargin = 1
       mdDefaultExchangeRate = 1
       mdPip = 0
-      mnCurrencyIndicator = enuGlobalCurrencyIndicator.InvalidCurrencyIndicator
+      mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuInvalid
       mdLeverage = 1
       mfPriceAdjustment = 0
       mfTypicalPrice = 0
 
       ' Do not calculate if symbol is not futures, options, derivatives or forex as Profit is not meaningful.
-      If (mnSymbolType <> enuSymbolType.Futures) And (mnSymbolType <> enuSymbolType.FuturesOption) And _
-         (mnSymbolType <> enuSymbolType.ForexPair) Then
+      If (mnSymbolType <> enuSymbolType.enuSymbolTypeFuture) And (mnSymbolType <> enuSymbolType.enuSymbolTypeOption) And _
+         (mnSymbolType <> enuSymbolType.enuSymbolTypeForex) Then
         Exit Sub
       End If
 
@@ -327,14 +327,14 @@ Public Class CProfitData
       mdDefaultMargin = oSymbol.Margin
       ' Futures with no margin stop here, keeping the default price factor and lot size. Forex
       ' pairs and futures options continue even with zero margin.
-      If mnSymbolType <> enuSymbolType.ForexPair AndAlso mnSymbolType <> enuSymbolType.FuturesOption AndAlso mdDefaultMargin = 0 Then
+      If mnSymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso mdDefaultMargin = 0 Then
         Exit Sub
       End If
 
       mdPriceFactor = oSymbol.PriceFactor
       ' A zero factor is replaced by 1 and setup stops before lot size, forex fields and series
       ' are read. Futures options keep a zero factor and continue.
-      If (mdPriceFactor = 0) AndAlso (mnSymbolType <> enuSymbolType.FuturesOption) Then
+      If (mdPriceFactor = 0) AndAlso (mnSymbolType <> enuSymbolType.enuSymbolTypeOption) Then
         mdPriceFactor = 1
         Exit Sub
       End If
@@ -342,7 +342,7 @@ Public Class CProfitData
       mdLotSize = oSymbol.LotSize
       mfTypicalPrice = oSymbol.TypicalPrice
 
-      If mnSymbolType = enuSymbolType.ForexPair Then
+      If mnSymbolType = enuSymbolType.enuSymbolTypeForex Then
         mnCurrencyIndicator = oSymbol.GlobalCurrencyIndicator
         mdSpread = oSymbol.Spread
 
@@ -362,7 +362,7 @@ Public Class CProfitData
 
         ' Only USD-priced pairs load series; all other pairs get their margin and rate from the
         ' caller or from fixed values.
-        If mnCurrencyIndicator = enuGlobalCurrencyIndicator.USDPriced Then
+        If mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyNotPresent Then
           ' GetForexExtraDP reads characters 0-2 and 3-5 of the commodity, so shorter names skip
           ' the series lookup rather than fail on Substring.
           If oSymbol.Commodity.Length >= 6 Then
@@ -461,8 +461,8 @@ Public Class CProfitData
     Dim sNativeFunc As String = String.Empty
     Try
       ' This is the same set of types that SetProfitData processes beyond the defaults.
-      UseMargin = mnSymbolType = enuSymbolType.ForexPair OrElse mnSymbolType = enuSymbolType.Futures _
-                OrElse mnSymbolType = enuSymbolType.FuturesOption
+      UseMargin = mnSymbolType = enuSymbolType.enuSymbolTypeForex OrElse mnSymbolType = enuSymbolType.enuSymbolTypeFuture _
+                OrElse mnSymbolType = enuSymbolType.enuSymbolTypeOption
     Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeFunc)
       Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeFunc, False)
     End Try
@@ -477,7 +477,7 @@ Public Class CProfitData
     Dim sNativeFunc As String = String.Empty
     Try
       'only calculate the price adjustments for futures
-      If mnSymbolType <> enuSymbolType.Futures Then Exit Sub
+      If mnSymbolType <> enuSymbolType.enuSymbolTypeFuture Then Exit Sub
 
       'both typical price and current price must be greater than 0
       If mfTypicalPrice <= 0 OrElse fClose <= 0 Then Exit Sub
@@ -550,7 +550,7 @@ Public Class CProfitData
     If Not oExginData.InvalidSymbol Then
       ' Downloads are attempted only in runtime mode with a connected server and a real-time feed,
       ' and only when data for this periodicity and compression has not finished loading.
-      If goGlobals.Mode = enuMode.RuntimeMode AndAlso goIDataServer.Connected AndAlso goGlobals.RealTimeDataFeed Then
+      If goGlobals.Mode = enuMode.REAL_MODE AndAlso goIDataServer.Connected AndAlso goGlobals.RealTimeDataFeed Then
         If Not oExginData.DataLoadDonePC(oDP.Periodicity, oDP.Compression) Then
           'If data access failed before then do not try to download again within 5 minutes
           If gcolDownloadFailures.TryGetValue(sExginSecID, dtLastTry) Then
@@ -598,7 +598,7 @@ Public Class CProfitData
       oExginData = goIDataServer.GetDataReference(sExginSecID, oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, Nothing)
 
       If Not oExginData.InvalidSymbol Then
-        If goGlobals.Mode = enuMode.RuntimeMode AndAlso goIDataServer.Connected AndAlso goGlobals.RealTimeDataFeed Then
+        If goGlobals.Mode = enuMode.REAL_MODE AndAlso goIDataServer.Connected AndAlso goGlobals.RealTimeDataFeed Then
           If Not oExginData.DataLoadDonePC(oDP.Periodicity, oDP.Compression) Then
             'If data access failed before then do not try to download again within 5 minutes
             If gcolDownloadFailures.TryGetValue(sExginSecID, dtLastTry) Then
@@ -643,16 +643,16 @@ Public Class CProfitData
     ' The default is stored first, so non-forex symbols succeed with margin = default. Every forex
     ' failure path below also leaves the default in place.
     mdCurrentMargin = mdDefaultMargin
-    If mnSymbolType <> enuSymbolType.ForexPair Then
+    If mnSymbolType <> enuSymbolType.enuSymbolTypeForex Then
       Return True
     End If
 
     Dim dMargin As Double
     ' Base-priced pairs take the caller's rate as the margin rate and counter-priced pairs use 1.
     ' Only other indicators read the margin series.
-    If mnCurrencyIndicator = enuGlobalCurrencyIndicator.BasePriced Then
+    If mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyBase Then
       dMargin = dExchangeRate
-    ElseIf mnCurrencyIndicator = enuGlobalCurrencyIndicator.CounterPriced Then
+    ElseIf mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter Then
       dMargin = 1 'Margin is counter priced, always 1
     Else 'Unknown, get from DP
       If moDPMargin Is Nothing Then
@@ -698,16 +698,16 @@ Public Class CProfitData
                     ByVal dDate As Date, ByVal dExchangeRate As Double) As Boolean
 
     mdCurrentExchangeRate = mdDefaultExchangeRate
-    If (mnSymbolType <> enuSymbolType.ForexPair) Then
+    If (mnSymbolType <> enuSymbolType.enuSymbolTypeForex) Then
       SetExchangeRateInternal = True
       Exit Function
     End If
 
     ' This is the mirror of the margin rule: base-priced pairs use 1 and counter-priced pairs use
     ' the caller's rate.
-    If mnCurrencyIndicator = enuGlobalCurrencyIndicator.BasePriced Then
+    If mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyBase Then
       mdCurrentExchangeRate = 1
-    ElseIf mnCurrencyIndicator = enuGlobalCurrencyIndicator.CounterPriced Then
+    ElseIf mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter Then
       mdCurrentExchangeRate = dExchangeRate
     Else
       If moDPExchangeRate Is Nothing Then

@@ -26,7 +26,7 @@ Imports ZenveLor
     Private mafPlotAtValues() As Single
     Private mafExecutionValues() As Single
     Private maoPositions()() As CPositionInfo
-    Private mnAcceptableSignals As enumAcceptableSignals = enumAcceptableSignals.LongAndShortSignals
+    Private mnAcceptableSignals As enumAcceptableSignals = enumAcceptableSignals.enuBoth
 
     ''' <summary>
     ''' NoSignal is dropped here only. The other AddSignal overloads pass every value through to
@@ -35,9 +35,9 @@ Imports ZenveLor
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal nRecordNumber As Integer)
         Dim sExtInfo As String = String.Empty
         Try
-            If (nSignal = enuSignals.NoSignal) Then Exit Sub
+            If (nSignal = enuSignals.enuSignalsNone) Then Exit Sub
 
-            AddSignal_Private(nSignal, nRecordNumber, 0.0!, 0.0!, enuPCDChartZone.EquityCurveEntryExitZone, Nothing)
+            AddSignal_Private(nSignal, nRecordNumber, 0.0!, 0.0!, enuPCDChartZone.enuChartZoneNone, Nothing)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExtInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
@@ -47,7 +47,7 @@ Imports ZenveLor
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal nRecordNumber As Integer, ByVal aoPositions() As CPositionInfo)
         Dim sExtInfo As String = String.Empty
         Try
-            AddSignal_Private(nSignal, nRecordNumber, 0.0!, 0.0!, enuPCDChartZone.EquityCurveEntryExitZone, aoPositions)
+            AddSignal_Private(nSignal, nRecordNumber, 0.0!, 0.0!, enuPCDChartZone.enuChartZoneNone, aoPositions)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExtInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
         End Try
@@ -57,7 +57,7 @@ Imports ZenveLor
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal fValue As Single, ByVal nRecordNumber As Integer)
         Dim sExtInfo As String = String.Empty
         Try
-            AddSignal_Private(nSignal, nRecordNumber, 0.0!, fValue, enuPCDChartZone.EquityCurveEntryExitZone, Nothing)
+            AddSignal_Private(nSignal, nRecordNumber, 0.0!, fValue, enuPCDChartZone.enuChartZoneNone, Nothing)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExtInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
         End Try
@@ -67,7 +67,7 @@ Imports ZenveLor
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal fValue As Single, ByVal nRecordNumber As Integer, ByVal aoPositions() As CPositionInfo)
         Dim sExtInfo As String = String.Empty
         Try
-            AddSignal_Private(nSignal, nRecordNumber, 0.0!, fValue, enuPCDChartZone.EquityCurveEntryExitZone, aoPositions)
+            AddSignal_Private(nSignal, nRecordNumber, 0.0!, fValue, enuPCDChartZone.enuChartZoneNone, aoPositions)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExtInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
         End Try
@@ -80,7 +80,7 @@ Imports ZenveLor
     Public Overrides Sub AddSignalToPlot(ByVal nSignal As enuSignals, ByVal nRec As Integer, ByVal fPlotAtValue As Single, ByVal nZone As enuPCDChartZone)
         Dim sExtInfo As String = String.Empty
         Try
-            If (nSignal = enuSignals.NoSignal Or nSignal = enuSignals.ActionSignal) Then Exit Sub
+            If (nSignal = enuSignals.enuSignalsNone Or nSignal = enuSignals.enuSignalsSRLevel) Then Exit Sub
             AddSignal_Private(nSignal, nRec, fPlotAtValue, 0.0!, nZone, Nothing)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExtInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
@@ -96,7 +96,7 @@ Imports ZenveLor
             Dim sExtInfo As String = String.Empty
             Try
                 If (mnNumSignals = 0) Then
-                    LastSignal = enuSignals.NoSignal
+                    LastSignal = enuSignals.enuSignalsNone
                 Else
                     LastSignal = manSignals(mnNumSignals - 1)
                 End If
@@ -147,6 +147,12 @@ Imports ZenveLor
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExtInfo, False)
         End Try
 
+    End Function
+
+    ''' <summary>The trade search of IOTSignals: GetNextTrade without positions.</summary>
+    Public Overrides Function GetNextTradeEx(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, _
+     ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
+        Return GetNextTradeInternal(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong, Nothing)
     End Function
 
     Public Overrides Function GetNextTrade(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, _
@@ -255,10 +261,10 @@ Imports ZenveLor
         Dim nCurrentSignal As enuSignals
         Dim nActualSignal As enuSignals
 
-        If mnAcceptableSignals = enumAcceptableSignals.LongSignalsOnly AndAlso nSignal = enuSignals.ShortSignal Then
+        If mnAcceptableSignals = enumAcceptableSignals.enuLongs AndAlso nSignal = enuSignals.enuSignalsShort Then
             Exit Sub
         End If
-        If mnAcceptableSignals = enumAcceptableSignals.ShortSignalsOnly AndAlso nSignal = enuSignals.LongSignal Then
+        If mnAcceptableSignals = enumAcceptableSignals.enuShorts AndAlso nSignal = enuSignals.enuSignalsLong Then
             Exit Sub
         End If
 
@@ -278,15 +284,15 @@ Imports ZenveLor
 
         ' The mask keeps only the signal kind. Comparisons against the previous signal ignore any
         ' extra bits.
-        nActualSignal = nSignal And enuSignals.SignalsOnlyMask
+        nActualSignal = nSignal And SIG_SIG_MASK
         ' This must run before the count is incremented at the end, so LastSignal still returns
         ' the previous signal and not the one being added.
-        nCurrentSignal = LastSignal And enuSignals.SignalsOnlyMask
+        nCurrentSignal = LastSignal And SIG_SIG_MASK
 
         ' The full value, extra bits included, is kept only for a long/short reversal or an exact
         ' ExitSignal. Every other signal is stored masked.
-        If (nCurrentSignal = enuSignals.ShortSignal And nActualSignal = enuSignals.LongSignal) Or (nCurrentSignal = enuSignals.LongSignal And nActualSignal = enuSignals.ShortSignal) _
-           Or nSignal = enuSignals.ExitSignal Then
+        If (nCurrentSignal = enuSignals.enuSignalsShort And nActualSignal = enuSignals.enuSignalsLong) Or (nCurrentSignal = enuSignals.enuSignalsLong And nActualSignal = enuSignals.enuSignalsShort) _
+           Or nSignal = enuSignals.enuSignalsExit Then
             manSignals(mnNumSignals) = nSignal
         Else
             manSignals(mnNumSignals) = nActualSignal
@@ -337,8 +343,8 @@ Imports ZenveLor
 
         For n = 0 To mnNumSignals - 1
             'ignore too early signals and exit signals
-            If manRecordNumbers(n) >= nNextEntryRec AndAlso (manSignals(n) = enuSignals.LongSignal Or manSignals(n) = enuSignals.ShortSignal) Then
-                bLong = manSignals(n) = enuSignals.LongSignal
+            If manRecordNumbers(n) >= nNextEntryRec AndAlso (manSignals(n) = enuSignals.enuSignalsLong Or manSignals(n) = enuSignals.enuSignalsShort) Then
+                bLong = manSignals(n) = enuSignals.enuSignalsLong
                 nEntryRec = manRecordNumbers(n)
                 ' Moving past this entry stops the next call from returning the same trade.
                 nNextEntryRec = nEntryRec + 1
@@ -348,7 +354,7 @@ Imports ZenveLor
                 ' the previous trade's exit record.
                 For m As Integer = n + 1 To mnNumSignals - 1
                     'look for next exit signal after the last one found
-                    If manRecordNumbers(m) > nLastExitRec And manSignals(m) = enuSignals.ExitSignal Then
+                    If manRecordNumbers(m) > nLastExitRec And manSignals(m) = enuSignals.enuSignalsExit Then
                         nExitRec = manRecordNumbers(m)
                         nLastExitRec = nExitRec
                         GetNextTradeInternal = True

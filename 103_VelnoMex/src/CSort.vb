@@ -45,19 +45,19 @@ Imports ZenveLor
             Dim tSortRecordY As TypeSortRecord = CType(oY, TypeSortRecord)
 
             Select Case mnSortType
-                Case enuSortType.SORT_NUMERIC_S
+                Case enuSortType.enuDataSingle
                     If mbAscending Then
                         Return tSortRecordX.fDataSingle.CompareTo(tSortRecordY.fDataSingle)
                     Else
                         Return tSortRecordY.fDataSingle.CompareTo(tSortRecordX.fDataSingle)
                     End If
-                Case enuSortType.SORT_NUMERIC_I
+                Case enuSortType.enuDataInteger
                     If mbAscending Then
                         Return tSortRecordX.nDataInteger.CompareTo(tSortRecordY.nDataInteger)
                     Else
                         Return tSortRecordY.nDataInteger.CompareTo(tSortRecordX.nDataInteger)
                     End If
-                Case enuSortType.SORT_STRING
+                Case enuSortType.enuDataString
                     If mbAscending Then
                         ' Binary comparison orders strings by character code, so case matters.
                         Return StrComp(tSortRecordX.sDataString, tSortRecordY.sDataString, CompareMethod.Binary)

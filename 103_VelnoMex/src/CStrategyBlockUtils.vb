@@ -176,7 +176,7 @@ Public Class CStrategyBlockUtils
                     End With
                 End If
             ElseIf oDPMain.Periodicity <> oPeriod.Periodicity Or oDPMain.Compression <> oPeriod.Compression Then
-                oDPRun = oDPMain.GetDP(enuDPConfirmation.DP_CONFIRM_NONE, oPeriod.Periodicity, oPeriod.Compression)
+                oDPRun = oDPMain.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oPeriod.Periodicity, oPeriod.Compression)
                 bDPChanged = True
             Else
                 ' The same symbol and the same period need no change, and the outputs are left as
@@ -224,7 +224,7 @@ Public Class CStrategyBlockUtils
                 Return True
             End If
 
-            oDPRun = oDP.GetDP(enuDPConfirmation.DP_CONFIRM_NONE, oPeriod.Periodicity, oPeriod.Compression)
+            oDPRun = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oPeriod.Periodicity, oPeriod.Compression)
             Return (Not oDPRun Is Nothing)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)

@@ -52,7 +52,7 @@ Public Class CTradeStats
 
                     oPositionInfo.EntryPrice = .fCurrentPrice
                     oPositionInfo.Quantity = .fQuantity
-                    If oPositionInfo.SymbolType = enuSymbolType.OPT Then
+                    If oPositionInfo.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         oOption = New COption
                         ParseOptionSymbol(oPositionInfo.Symbol, oOption.Call, sym, oOption.ExpirationDate, oOption.StrikePrice)
                         oPositionInfo.Contract = oOption
@@ -146,7 +146,7 @@ Public Class CTradeStats
                             oPositionInfo.StockPriceAtEntry = .fPrice
                         End If
 
-                        If oPositionInfo.SymbolType = enuSymbolType.OPT Then
+                        If oPositionInfo.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             oOption = New COption
                             ParseOptionSymbol(oPositionInfo.Symbol, oOption.Call, sOptSymbol, oOption.ExpirationDate, oOption.StrikePrice)
                             oPositionInfo.Contract = oOption
@@ -373,15 +373,15 @@ Public Class CTradeStats
 
         oPosition = colPositions(0)
         Select Case oPosition.SymbolType
-            Case enuSymbolType.STK, enuSymbolType.UND, enuSymbolType.ADR, enuSymbolType.BSK, enuSymbolType.ETF, enuSymbolType.IND
+            Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeOptionableEquity, enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeComposite, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeIndex
                 ' Stocks and similar types need price divided by leverage. For example, price
                 ' 50 with leverage 2 is 25 per share, or 2500 for 100 shares.
                 dLongContractMargin = oPosition.EntryPrice / fStockLeverage
-            Case enuSymbolType.FUT, enuSymbolType.FXD, enuSymbolType.FXS, enuSymbolType.FXF
+            Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeForex, enuSymbolType.enuSymbolTypeForex, enuSymbolType.enuSymbolTypeForex
                 ' Futures and FX use the per-unit Margin carried on the position, not its
                 ' price.
                 dLongContractMargin = oPosition.Margin
-            Case enuSymbolType.OPT, enuSymbolType.NWT
+            Case enuSymbolType.enuSymbolTypeOption, enuSymbolType.enuSymbolTypeOption
                 If oPosition.Quantity >= 0 Then
                     ' A long option needs its full premium.
                     dLongContractMargin = oPosition.EntryPrice
@@ -421,10 +421,10 @@ Public Class CTradeStats
         Dim oPos As CPositionInfo
         Dim oOpt As CPositionInfo
 
-        If colPositions(0).SymbolType <> enuSymbolType.OPT AndAlso colPositions(1).SymbolType = enuSymbolType.OPT Then
+        If colPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso colPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPos = colPositions(0)
             oOpt = colPositions(1)
-        ElseIf colPositions(1).SymbolType <> enuSymbolType.OPT AndAlso colPositions(0).SymbolType = enuSymbolType.OPT Then
+        ElseIf colPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso colPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPos = colPositions(1)
             oOpt = colPositions(0)
         End If
@@ -471,7 +471,7 @@ Public Class CTradeStats
         'Same expiration same underlier call spread / same expiration same underlier put spread
         'Same expiration same underlier sell irregular call spread / same expiration same underlier sell irregular put spread
         'Same expiration same underlier long strong buy call spread / same expiration same underlier long strong buy put spread
-        If colPositions(0).SymbolType = enuSymbolType.OPT AndAlso colPositions(1).SymbolType = enuSymbolType.OPT Then
+        If colPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso colPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
             ' Legs on different underlyings never combine.
             If colPositions(0).Contract.UnderlyingSymbol <> colPositions(1).Contract.UnderlyingSymbol Then
                 Return False
@@ -566,21 +566,21 @@ Public Class CTradeStats
         Dim oCall As CPositionInfo
         ' oPut and oCall are only the first and second option in list order. Their real type
         ' is tested through Contract.Call further down.
-        If colPositions(0).SymbolType <> enuSymbolType.OPT AndAlso _
-            colPositions(1).SymbolType = enuSymbolType.OPT AndAlso _
-            colPositions(2).SymbolType = enuSymbolType.OPT Then
+        If colPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(2).SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPos = colPositions(0)
             oPut = colPositions(1)
             oCall = colPositions(2)
-        ElseIf colPositions(0).SymbolType = enuSymbolType.OPT AndAlso _
-            colPositions(1).SymbolType <> enuSymbolType.OPT AndAlso _
-            colPositions(2).SymbolType = enuSymbolType.OPT Then
+        ElseIf colPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(2).SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPos = colPositions(1)
             oPut = colPositions(0)
             oCall = colPositions(2)
-        ElseIf colPositions(0).SymbolType = enuSymbolType.OPT AndAlso _
-            colPositions(1).SymbolType = enuSymbolType.OPT AndAlso _
-            colPositions(2).SymbolType <> enuSymbolType.OPT Then
+        ElseIf colPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso _
+            colPositions(2).SymbolType <> enuSymbolType.enuSymbolTypeOption Then
             oPos = colPositions(2)
             oPut = colPositions(0)
             oCall = colPositions(1)
@@ -648,10 +648,10 @@ Public Class CTradeStats
                                       ByRef dMargin As Double) As Boolean
         dMargin = 0
         'Box
-        If colPositions(0).SymbolType <> enuSymbolType.OPT OrElse _
-            colPositions(1).SymbolType <> enuSymbolType.OPT OrElse _
-            colPositions(2).SymbolType <> enuSymbolType.OPT OrElse _
-            colPositions(3).SymbolType <> enuSymbolType.OPT Then
+        If colPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse _
+            colPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse _
+            colPositions(2).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse _
+            colPositions(3).SymbolType <> enuSymbolType.enuSymbolTypeOption Then
             Return False
         End If
         If colPositions(0).Contract.ExpirationDate <> colPositions(1).Contract.ExpirationDate OrElse _
@@ -884,7 +884,7 @@ Public Class CTradeStats
                     ' underlier price for anything else.
                     If dPrice = 0 Then dPrice = .Last
                     If dPrice = 0 Then
-                        If .SymbolType = enuSymbolType.OPT Then
+                        If .SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             CalculateOptionValue(.Contract.Call, fPriceUnderlier, .Contract.StrikePrice, .Interest(nDPRec), .IV(nDPRec), dDate, .Contract.ExpirationDate, dPrice)
                         Else
                             dPrice = fPriceUnderlier
@@ -921,14 +921,14 @@ Public Class CTradeStats
             ' simulated present is read.
             oDateCurrent = oDP.Date(nRec)
 
-            If goGlobals.Mode = enuMode.Replay OrElse goGlobals.Mode = enuMode.Simulation Then
+            If goGlobals.Mode = enuMode.GAME_MODE OrElse goGlobals.Mode = enuMode.SIMULATION_MODE Then
                 If oDateCurrent > goGlobals.OT_Now Then
                     oDateCurrent = goGlobals.OT_Now
                 End If
             End If
 
             Dim oDPDaily As CNSDPBase
-            oDPDaily = oDP.GetDP(0, enuPeriodicity.DAY, 1)              'Take last confirmed daily bar
+            oDPDaily = oDP.GetDP(0, enuPeriodicity.enuPeriodDaily, 1)              'Take last confirmed daily bar
             nRecDaily = oDPDaily.FindRecordByDate(oDateCurrent)
             If nRec < 0 Then
                 Return 0
@@ -936,7 +936,7 @@ Public Class CTradeStats
 
             For i As Integer = 0 To colPositions.Count - 1
                 With colPositions(i)
-                    If .SymbolType = enuSymbolType.OPT Then
+                    If .SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         ' Options take their last price from the daily record, and other
                         ' positions take oDP's close at nRec.
                         dAmount = dAmount + (.Quantity * .OptionLast(oDPDaily, nRecDaily))
@@ -979,11 +979,11 @@ Public Class CTradeStats
 
             Dim oDPDaily As CNSDPBase
             Dim nRecDaily As Integer
-            oDPDaily = oDP.GetDP(0, enuPeriodicity.DAY, 1)              'Take last confirmed daily bar
+            oDPDaily = oDP.GetDP(0, enuPeriodicity.enuPeriodDaily, 1)              'Take last confirmed daily bar
             ' IV and interest come from the daily record at dDate, which is capped at OT_Now
             ' in Replay or Simulation. The option itself is valued at dTargetDate.
             nRecDaily = oDPDaily.FindRecordByDate(dDate)
-            If goGlobals.Mode = enuMode.Replay OrElse goGlobals.Mode = enuMode.Simulation Then
+            If goGlobals.Mode = enuMode.GAME_MODE OrElse goGlobals.Mode = enuMode.SIMULATION_MODE Then
                 If dDate > goGlobals.OT_Now Then
                     nRecDaily = oDPDaily.FindRecordByDate(goGlobals.OT_Now)
                 End If
@@ -995,7 +995,7 @@ Public Class CTradeStats
 
             For i As Integer = 0 To colPositions.Count - 1
                 With colPositions(i)
-                    If .SymbolType = enuSymbolType.OPT Then
+                    If .SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         CalculateOptionValue(.Contract.Call, fPrice, .Contract.StrikePrice, .Interest(nRecDaily), .IV(nRecDaily), dTargetDate, .Contract.ExpirationDate, fPriceT)
                         dAmount = dAmount + (.Quantity * fPriceT)
                     Else
@@ -1049,7 +1049,7 @@ Public Class CTradeStats
             'Get longest date
             Dim dLongestExpirationDate As Date = New Date(621356832000000000)
             For i As Integer = 0 To colPositions.Count - 1
-                If colPositions(i).SymbolType = enuSymbolType.OPT Then
+                If colPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     If colPositions(i).Contract.ExpirationDate > dLongestExpirationDate OrElse _
                         dLongestExpirationDate = New Date(621356832000000000) Then
                         dLongestExpirationDate = colPositions(i).Contract.ExpirationDate
@@ -1060,7 +1060,7 @@ Public Class CTradeStats
             'Go thru positions
             For i As Integer = 0 To colPositions.Count - 1
                 With colPositions(i)
-                    If .SymbolType = enuSymbolType.OPT Then
+                    If .SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         'No bid ask
                         If .Bid = 0 And .Ask = 0 Then
                             dIV = .IV(nDPRec)
@@ -1207,7 +1207,7 @@ Public Class CTradeStats
 
         Try
             For i As Integer = 0 To colPositions.Count - 1
-                If colPositions(i).SymbolType = enuSymbolType.OPT Then
+                If colPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     ' The total is held in an Int32, so each addition rounds to the nearest
                     ' integer with ties to even. For example, 150 shares count as 2 contracts
                     ' and 250 shares as 2.

@@ -157,7 +157,7 @@ Partial Public Class CUtility
 
                 ' Tick data shows the long time with seconds, other intraday periods the short
                 ' time. Non-intraday periods get the date only.
-                If nPeriodicity = enuPeriodicity.nPeriodicityTick Then
+                If nPeriodicity = enuPeriodicity.enuPeriodTicks Then
                     FormatDate = sShortDate & Format(dDate, "long time")
                 Else
                     FormatDate = sShortDate & Format(dDate, "short time")
@@ -182,7 +182,7 @@ Partial Public Class CUtility
                 Exit Function
             End If
             If (fVolume / 1000000) < 1 Then
-                If (goGlobals.Mode = enuMode.wAppProClient) Then
+                If (goGlobals.Mode = enuMode.REMOTE_MODE) Then
                     ' One decimal is shown only while the scaled part has one digit: 1500 gives
                     ' 1.5K, 15000 gives 15K.
                     FormatVolume = TL("%1K", IIf(Len(Format(fVolume / 1000, "0")) > 1, Format(fVolume / 1000, "0"), Format(fVolume / 1000, "0.0"))) '1K = 1 thousand
@@ -192,7 +192,7 @@ Partial Public Class CUtility
                 End If
             Else
 
-                If (goGlobals.Mode = enuMode.wAppProClient) Then
+                If (goGlobals.Mode = enuMode.REMOTE_MODE) Then
                     FormatVolume = TL("%1M", IIf(Len(Format(fVolume / 1000000, "0")) > 1, Format(fVolume / 1000000, "0"), Format(fVolume / 1000000, "0.0"))) '1M = 1 million
                 Else
                     FormatVolume = TL("%1 M", Format(fVolume / 1000000, "0.0")) '1M = 1 million
@@ -502,15 +502,15 @@ Partial Public Class CUtility
             ' Reads the keyboard state at the moment of the call, not at the time of the event
             ' being handled. nKeyMask starts at 0, so no key held returns 0.
             If My.Computer.Keyboard.AltKeyDown Then
-                nKeyMask = enuKeyMasks.nKeyAlt
+                nKeyMask = enuKeyMasks.enuAltMask
             End If
 
             If My.Computer.Keyboard.CtrlKeyDown Then
-                nKeyMask = nKeyMask Or enuKeyMasks.nKeyCtrl
+                nKeyMask = nKeyMask Or enuKeyMasks.enuCtrlMask
             End If
 
             If My.Computer.Keyboard.ShiftKeyDown Then
-                nKeyMask = nKeyMask Or enuKeyMasks.nKeyShift
+                nKeyMask = nKeyMask Or enuKeyMasks.enuShiftMask
             End If
 
             GetModifierKeys = nKeyMask
@@ -529,15 +529,15 @@ Partial Public Class CUtility
             ' Each test is an equality, so only a single-button value is recognised; a combination
             ' such as Left Or Right returns 0.
             If nEventMouseButtons = MouseButtons.Left Then
-                nMouseButton = enuMouseButtons.nMouseLeft
+                nMouseButton = enuMouseButtons.enuLeftButton
             End If
 
             If nEventMouseButtons = MouseButtons.Middle Then
-                nMouseButton = nMouseButton Or enuMouseButtons.nMouseMiddle
+                nMouseButton = nMouseButton Or enuMouseButtons.enuMiddleButton
             End If
 
             If nEventMouseButtons = MouseButtons.Right Then
-                nMouseButton = nMouseButton Or enuMouseButtons.nMouseRight
+                nMouseButton = nMouseButton Or enuMouseButtons.enuRightButton
             End If
 
             GetMouseButton = nMouseButton

@@ -361,16 +361,16 @@ Done:
         Exit Function
       End If
       Select Case nVoteMethod
-        Case ZenveLor.enuGroupVotingMethod.GV_MAJORITY
+        Case ZenveLor.enuGroupVotingMethod.enuMajority
           fNeedPct = 0.501
           ' Majority counts only sources that voted, and 0.501 demands more than half. With 3
           ' longs, 2 shorts and 10 sources, majority gives 3/5 = 0.6 and a buy, while unanimous
           ' gives 3/10 and no signal.
           fTotalCount = nNumLongs + nNumShorts
-        Case ZenveLor.enuGroupVotingMethod.GV_UNANIMOUS
+        Case ZenveLor.enuGroupVotingMethod.enuAll
           fNeedPct = 1.0
           fTotalCount = nNumSources
-        Case ZenveLor.enuGroupVotingMethod.GV_XPCT_AGREE
+        Case ZenveLor.enuGroupVotingMethod.enuPercentage
           ' fVotePct is compared against a fraction of nNumSources, so it is expected in the range
           ' 0..1 and not 0..100.
           fNeedPct = fVotePct
@@ -381,13 +381,13 @@ Done:
 
       If (nNumLongs > nNumShorts) Then
         If ((nNumLongs > 0) And ((nNumLongs / fTotalCount) >= fNeedPct)) Then
-          Return ZenveLor.enuSignals.SIGNAL_BUY
+          Return ZenveLor.enuSignals.enuSignalsLong
         Else
           Exit Function
         End If
       ElseIf (nNumShorts > nNumLongs) Then
         If ((nNumShorts > 0) And ((nNumShorts / fTotalCount) >= fNeedPct)) Then
-          Return ZenveLor.enuSignals.SIGNAL_SELLSHORT
+          Return ZenveLor.enuSignals.enuSignalsShort
         Else
           Exit Function
         End If

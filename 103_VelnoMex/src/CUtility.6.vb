@@ -180,10 +180,10 @@ Partial Public Class CUtility
                 Return False
             End If
             'get the daily array
-            If oDP.Periodicity <> enuPeriodicity.Daily Then
+            If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily Then
                 ' Non-daily data takes the previous close from a daily series, and the record's
                 ' date must lie past the second daily record.
-                oDPD = oDP.GetDP(enuDPConfirmation.Unconfirmed, enuPeriodicity.Daily, 1)
+                oDPD = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
                 If oDPD Is Nothing OrElse oDPD.NumRec < 2 Then
                     'error is handled outside
                     Return False
@@ -530,17 +530,17 @@ Partial Public Class CUtility
                 fValue = fPrice1 * fWt1 * fPriceFactor1 + fPrice2 * fWt2 * fPriceFactor2
             Else
                 Select Case nOperation
-                    Case enuSpreadOperation.Add
+                    Case enuSpreadOperation.Addition
                         fValue = fPrice1 * fWt1 + fPrice2 * fWt2
-                    Case enuSpreadOperation.Subtract
+                    Case enuSpreadOperation.SubtractionAB
                         fValue = fPrice1 * fWt1 - fPrice2 * fWt2
-                    Case enuSpreadOperation.SubtractReverse
+                    Case enuSpreadOperation.SubtractionBA
                         fValue = fPrice2 * fWt2 - fPrice1 * fWt1
-                    Case enuSpreadOperation.Multiply
+                    Case enuSpreadOperation.Multiplication
                         fValue = fPrice1 * fWt1 * fPrice2 * fWt2
-                    Case enuSpreadOperation.Divide
+                    Case enuSpreadOperation.DivisionAB
                         fValue = fPrice1 * fWt1 / fPrice2 * fWt2
-                    Case enuSpreadOperation.DivideReverse
+                    Case enuSpreadOperation.DivisionBA
                         fValue = fPrice2 * fWt2 / fPrice1 * fWt1
                 End Select
             End If

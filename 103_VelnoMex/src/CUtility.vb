@@ -53,6 +53,9 @@ Partial Public Class CUtility
     '' Table for Removed TimeFrames
     Private msRemovedTimeFrames() As String
 
+    '' Table for TimeFrames
+    Private moTimeFrames As SortedList(Of String, CPeriod)
+
     '' Table for caching of GAsignals values
     Private mcolGASignalsCache As New Dictionary(Of String, CGASignals)
 

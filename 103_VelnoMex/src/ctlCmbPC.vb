@@ -44,6 +44,11 @@ Public Class ctlCmbPC
 
         Public nPeriodicity As enuPeriodicity
         Public nCompression As Short
+
+        Public Sub New(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+            Me.nPeriodicity = nPeriodicity
+            Me.nCompression = nCompression
+        End Sub
     End Class
     ''' <summary>
     ''' Shadows hides ComboBox.Click from callers using this type, so they receive the parsed

@@ -74,38 +74,38 @@ Public Partial Class ctlCommissions
             Select Case oCommissions.CommissionTypeStocks
                 ' With no Case Else, a value outside the enum leaves whichever option the designer
                 ' checked, which is the dollar option.
-                Case enuCalculationMethod.calcDollar : optStocksDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optStocksPercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optStocksDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optStocksPercent.Checked = True
             End Select
             Select Case oCommissions.CommissionReferenceStocks
                 ' Setting the reference fires optStocksShare_CheckedChanged, which forces
                 ' chkIncremental. That is why the stored IncrementalCommissionEnabled is applied
                 ' after this block and not before it.
-                Case enuCommissionReference.kContract : optStocksShare.Checked = True
-                Case enuCommissionReference.kTrade : optStocksTrade.Checked = True
+                Case enuCommissionReference.enuShareContract : optStocksShare.Checked = True
+                Case enuCommissionReference.enuTrade : optStocksTrade.Checked = True
             End Select
             ' This must stay after the stocks reference block, or the handler above would
             ' overwrite the loaded flag.
             chkIncremental.Checked = oCommissions.IncrementalCommissionEnabled
             Select Case oCommissions.IncrementalCommissionType
-                Case enuCalculationMethod.calcDollar : optIncrementalDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optIncrementalPercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optIncrementalDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optIncrementalPercent.Checked = True
             End Select
             ' The limit is an Integer, so ToString gives whole shares with no decimal format.
             txtIncrementalLimit.Text = oCommissions.IncrementalCommissionLimit.ToString
             chkMaxPerTrade.Checked = oCommissions.MaxCommissionEnabled
             txtMaxPerTrade.Text = Format(oCommissions.MaxCommission, "0.####")
             Select Case oCommissions.MaxCommissionType
-                Case enuCalculationMethod.calcDollar : optMaxDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optMaxPercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optMaxDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optMaxPercent.Checked = True
             End Select
             chkMinPerTrade.Checked = oCommissions.MinCommissionEnabled
             txtMinPerTrade.Text = Format(oCommissions.MinCommission, "0.####")
             txtIncremental.Text = Format(oCommissions.IncrementalCommission, "0.####")
             txtFunds.Text = Format(oCommissions.CommissionFunds, "0.####")
             Select Case oCommissions.CommissionTypeFunds
-                Case enuCalculationMethod.calcDollar : optFundsDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optFundsPercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optFundsDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optFundsPercent.Checked = True
             End Select
             txtOptionsPerContract.Text = Format(oCommissions.CommissionOptionsPerContract, "0.####")
             ' Per trade options commissions are shown with at most two decimals, for example 2.126
@@ -113,33 +113,33 @@ Public Partial Class ctlCommissions
             txtOptionsPerTrade.Text = Format(oCommissions.CommissionOptionsPerTrade, "#0.##")
             txtFutures.Text = Format(oCommissions.CommissionFutures, "0.####")
             Select Case oCommissions.CommissionTypeFutures
-                Case enuCalculationMethod.calcDollar : optFuturesDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optFuturesPercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optFuturesDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optFuturesPercent.Checked = True
             End Select
             Select Case oCommissions.CommissionReferenceFutures
-                Case enuCommissionReference.kContract : optFuturesContract.Checked = True
-                Case enuCommissionReference.kTrade : optFuturesTrade.Checked = True
+                Case enuCommissionReference.enuShareContract : optFuturesContract.Checked = True
+                Case enuCommissionReference.enuTrade : optFuturesTrade.Checked = True
             End Select
 
             txtStockSlippage.Text = Format(oCommissions.SlippageStocks, "0.####")
             Select Case oCommissions.SlippageTypeStocks
-                Case enuCalculationMethod.calcDollar : optStockSlippageDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optStockSlippagePercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optStockSlippageDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optStockSlippagePercent.Checked = True
             End Select
             txtFundSlippage.Text = Format(oCommissions.SlippageFunds, "0.####")
             Select Case oCommissions.SlippageTypeFunds
-                Case enuCalculationMethod.calcDollar : optFundSlippageDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optFundSlippagePercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optFundSlippageDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optFundSlippagePercent.Checked = True
             End Select
             txtOptionSlippage.Text = Format(oCommissions.SlippageOptions, "0.####")
             Select Case oCommissions.SlippageTypeOptions
-                Case enuCalculationMethod.calcDollar : optOptionSlippageDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optOptionSlippagePercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optOptionSlippageDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optOptionSlippagePercent.Checked = True
             End Select
             txtFutureSlippage.Text = Format(oCommissions.SlippageFutures, "0.####")
             Select Case oCommissions.SlippageTypeFutures
-                Case enuCalculationMethod.calcDollar : optFutureSlippageDollar.Checked = True
-                Case enuCalculationMethod.calcPercent : optFutureSlippagePercent.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodNet : optFutureSlippageDollar.Checked = True
+                Case enuCalculationMethod.enuCalculationMethodPercent : optFutureSlippagePercent.Checked = True
             End Select
             ' Runs after all values are loaded, so the dependent inputs match the restored
             ' checkboxes.
@@ -229,51 +229,51 @@ Public Partial Class ctlCommissions
             oCommissions.CommissionStocks = CType(txtStocks.Text, Double)
             ' Each pair of options shares one panel, so exactly one of them is checked and exactly
             ' one assignment applies.
-            If optStocksDollar.Checked Then oCommissions.CommissionTypeStocks = enuCalculationMethod.calcDollar
-            If optStocksPercent.Checked Then oCommissions.CommissionTypeStocks = enuCalculationMethod.calcPercent
+            If optStocksDollar.Checked Then oCommissions.CommissionTypeStocks = enuCalculationMethod.enuCalculationMethodNet
+            If optStocksPercent.Checked Then oCommissions.CommissionTypeStocks = enuCalculationMethod.enuCalculationMethodPercent
             ' For stocks, the Share option is stored as kContract. Initialize maps it back the
             ' same way.
-            If optStocksShare.Checked Then oCommissions.CommissionReferenceStocks = enuCommissionReference.kContract
-            If optStocksTrade.Checked Then oCommissions.CommissionReferenceStocks = enuCommissionReference.kTrade
+            If optStocksShare.Checked Then oCommissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract
+            If optStocksTrade.Checked Then oCommissions.CommissionReferenceStocks = enuCommissionReference.enuTrade
             oCommissions.MaxCommission = CType(txtMaxPerTrade.Text, Double)
-            If optMaxDollar.Checked Then oCommissions.MaxCommissionType = enuCalculationMethod.calcDollar
-            If optMaxPercent.Checked Then oCommissions.MaxCommissionType = enuCalculationMethod.calcPercent
+            If optMaxDollar.Checked Then oCommissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodNet
+            If optMaxPercent.Checked Then oCommissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodPercent
             oCommissions.MaxCommissionEnabled = chkMaxPerTrade.Checked
             oCommissions.MinCommission = CType(txtMinPerTrade.Text, Double)
             oCommissions.MinCommissionEnabled = chkMinPerTrade.Checked
 
             oCommissions.IncrementalCommission = CType(txtIncremental.Text, Double)
-            If optIncrementalDollar.Checked Then oCommissions.IncrementalCommissionType = enuCalculationMethod.calcDollar
-            If optIncrementalPercent.Checked Then oCommissions.IncrementalCommissionType = enuCalculationMethod.calcPercent
+            If optIncrementalDollar.Checked Then oCommissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodNet
+            If optIncrementalPercent.Checked Then oCommissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodPercent
             ' CType to Integer rounds half to even, and ValidateInput accepts fractions. For
             ' example, "500.5" becomes 500 and "501.5" becomes 502.
             oCommissions.IncrementalCommissionLimit = CType(txtIncrementalLimit.Text, Integer)
             oCommissions.IncrementalCommissionEnabled = chkIncremental.Checked
 
             oCommissions.CommissionFunds = CType(txtFunds.Text, Double)
-            If optFundsDollar.Checked Then oCommissions.CommissionTypeFunds = enuCalculationMethod.calcDollar
-            If optFundsPercent.Checked Then oCommissions.CommissionTypeFunds = enuCalculationMethod.calcPercent
+            If optFundsDollar.Checked Then oCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
+            If optFundsPercent.Checked Then oCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodPercent
 
             oCommissions.CommissionOptionsPerContract = CType(txtOptionsPerContract.Text, Double)
             oCommissions.CommissionOptionsPerTrade = CType(txtOptionsPerTrade.Text, Double)
             oCommissions.CommissionFutures = CType(txtFutures.Text, Double)
-            If optFuturesDollar.Checked Then oCommissions.CommissionTypeFutures = enuCalculationMethod.calcDollar
-            If optFuturesPercent.Checked Then oCommissions.CommissionTypeFutures = enuCalculationMethod.calcPercent
-            If optFuturesContract.Checked Then oCommissions.CommissionReferenceFutures = enuCommissionReference.kContract
-            If optFuturesTrade.Checked Then oCommissions.CommissionReferenceFutures = enuCommissionReference.kTrade
+            If optFuturesDollar.Checked Then oCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodNet
+            If optFuturesPercent.Checked Then oCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodPercent
+            If optFuturesContract.Checked Then oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
+            If optFuturesTrade.Checked Then oCommissions.CommissionReferenceFutures = enuCommissionReference.enuTrade
 
             oCommissions.SlippageStocks = CType(txtStockSlippage.Text, Double)
-            If optStockSlippageDollar.Checked Then oCommissions.SlippageTypeStocks = enuCalculationMethod.calcDollar
-            If optStockSlippagePercent.Checked Then oCommissions.SlippageTypeStocks = enuCalculationMethod.calcPercent
+            If optStockSlippageDollar.Checked Then oCommissions.SlippageTypeStocks = enuCalculationMethod.enuCalculationMethodNet
+            If optStockSlippagePercent.Checked Then oCommissions.SlippageTypeStocks = enuCalculationMethod.enuCalculationMethodPercent
             oCommissions.SlippageFunds = CType(txtFundSlippage.Text, Double)
-            If optFundSlippageDollar.Checked Then oCommissions.SlippageTypeFunds = enuCalculationMethod.calcDollar
-            If optFundSlippagePercent.Checked Then oCommissions.SlippageTypeFunds = enuCalculationMethod.calcPercent
+            If optFundSlippageDollar.Checked Then oCommissions.SlippageTypeFunds = enuCalculationMethod.enuCalculationMethodNet
+            If optFundSlippagePercent.Checked Then oCommissions.SlippageTypeFunds = enuCalculationMethod.enuCalculationMethodPercent
             oCommissions.SlippageOptions = CType(txtOptionSlippage.Text, Double)
-            If optOptionSlippageDollar.Checked Then oCommissions.SlippageTypeOptions = enuCalculationMethod.calcDollar
-            If optOptionSlippagePercent.Checked Then oCommissions.SlippageTypeOptions = enuCalculationMethod.calcPercent
+            If optOptionSlippageDollar.Checked Then oCommissions.SlippageTypeOptions = enuCalculationMethod.enuCalculationMethodNet
+            If optOptionSlippagePercent.Checked Then oCommissions.SlippageTypeOptions = enuCalculationMethod.enuCalculationMethodPercent
             oCommissions.SlippageFutures = CType(txtFutureSlippage.Text, Double)
-            If optFutureSlippageDollar.Checked Then oCommissions.SlippageTypeFutures = enuCalculationMethod.calcDollar
-            If optFutureSlippagePercent.Checked Then oCommissions.SlippageTypeFutures = enuCalculationMethod.calcPercent
+            If optFutureSlippageDollar.Checked Then oCommissions.SlippageTypeFutures = enuCalculationMethod.enuCalculationMethodNet
+            If optFutureSlippagePercent.Checked Then oCommissions.SlippageTypeFutures = enuCalculationMethod.enuCalculationMethodPercent
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), vMethodName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & vMethodName, False)

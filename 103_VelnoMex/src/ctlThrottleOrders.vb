@@ -99,7 +99,7 @@ Friend Class ctlThrottleOrders
                         ' gives 2000.
                         oThrottleTrade.nQuantity = mdtOrders.Rows(nRow)("Qty")
 
-                        If eSymbolType = enuSymbolType.FX Then
+                        If eSymbolType = enuSymbolType.enuSymbolTypeForex Then
                             oDP = moDataManager.GetDP(sNativeSymbol, sCountry, sExchange, eSymbolType, goGlobals.MainPeriodicity, goGlobals.MainCompression)
                             If oDP IsNot Nothing Then
                                 If oDP.ProfitData IsNot Nothing Then
@@ -221,7 +221,7 @@ Friend Class ctlThrottleOrders
                 dblValue = mdvOrders.Item(e.Row)(sField)
                 ' For example, 1.2345678 shows as 1.23457 for FX or Index, and as 1.23 for other
                 ' types.
-                If eSymbolType = enuSymbolType.FX Or eSymbolType = enuSymbolType.Index Then
+                If eSymbolType = enuSymbolType.enuSymbolTypeForex Or eSymbolType = enuSymbolType.enuSymbolTypeIndex Then
                     e.Value = Math.Round(dblValue, 5).ToString
                 Else
                     e.Value = Math.Round(dblValue, 2).ToString
@@ -470,16 +470,16 @@ Friend Class ctlThrottleOrders
             oDP = Nothing
 
             If dLastPrice > 0 Then
-                If eSymbolType = enuSymbolType.FX Or eSymbolType = enuSymbolType.Index Then
+                If eSymbolType = enuSymbolType.enuSymbolTypeForex Or eSymbolType = enuSymbolType.enuSymbolTypeIndex Then
                     mdtOrders.Rows(nRow)("Last") = Math.Round(dLastPrice, 5).ToString
                 Else
                     mdtOrders.Rows(nRow)("Last") = Math.Round(dLastPrice, 2).ToString
                 End If
                 ' Net is |Qty × price| for stocks, e.g. 100 × 25.50 = 2,550. For options it is
                 ' |Qty × margin| when the margin is above 0. Other types keep their Net.
-                If eSymbolType = enuSymbolType.Stock Then
+                If eSymbolType = enuSymbolType.enuSymbolTypeStock Then
                     mdtOrders.Rows(nRow)("Net") = Math.Abs(nQuantity * dLastPrice)
-                ElseIf eSymbolType = enuSymbolType.Option Then
+                ElseIf eSymbolType = enuSymbolType.enuSymbolTypeOption Then
                     dMargin = drRow("Margin")
                     If dMargin > 0 Then mdtOrders.Rows(nRow)("Net") = Math.Abs(nQuantity * dMargin)
                 End If
@@ -577,7 +577,6 @@ Friend Class ctlThrottleOrders
     End Sub
 
     Friend Function UseAllBP(ByVal fPercentBP As Single, ByVal bTradeInIncrements As Boolean, ByVal nIncrements As Integer, ByVal bAllowOddLots As Boolean) As Single
-        Dim oTicket As TypeOrderTicket
         Dim dLastPrice As Double
         Dim dValue As Double
         Dim dMargin As Double
@@ -607,7 +606,7 @@ Friend Class ctlThrottleOrders
                 dLastPrice = mdtOrders.Rows(i)("Last")
                 eSymbolType = CType(mdtOrders.Rows(i)("SymbolType"), enuSymbolType)
                 If dLastPrice > 0 Then
-                    If eSymbolType = enuSymbolType.Stock Then
+                    If eSymbolType = enuSymbolType.enuSymbolTypeStock Then
                         ' For example, 16% of 100,000 at a price of 40 gives 400 shares.
                         nQuantity = CType(Math.Floor((fQty * dAcctValue / 100 / dLastPrice)), Integer)
 
@@ -627,7 +626,7 @@ Friend Class ctlThrottleOrders
                         End If
                         mdtOrders.Rows(i)("Qty") = nQuantity
                         mdtOrders.Rows(i)("Net") = Math.Abs(nQuantity * dLastPrice)
-                    ElseIf eSymbolType = enuSymbolType.Option Then
+                    ElseIf eSymbolType = enuSymbolType.enuSymbolTypeOption Then
                         dMargin = mdtOrders.Rows(i)("Margin")
                         If dMargin > 0 Then
                             nQuantity = CType(Math.Floor((fQty * dAcctValue / 100 / dMargin)), Integer)
@@ -662,13 +661,13 @@ Friend Class ctlThrottleOrders
             dLastPrice = mdtOrders.Rows(i)("Last")
             eSymbolType = CType(mdtOrders.Rows(i)("SymbolType"), enuSymbolType)
             If dLastPrice > 0 Then
-                If eSymbolType = enuSymbolType.Stock Then
+                If eSymbolType = enuSymbolType.enuSymbolTypeStock Then
                     ' Every row, ticked or not, gets the full percent, not a share of it. For
                     ' example, 5% of 100,000 at 50 gives 100 shares.
                     nQuantity = CType(Math.Floor((fPercentBP * dAcctValue / 100 / dLastPrice)), Integer)
                     mdtOrders.Rows(i)("Qty") = nQuantity
                     mdtOrders.Rows(i)("Net") = Math.Abs(nQuantity * dLastPrice)
-                ElseIf eSymbolType = enuSymbolType.Option Then
+                ElseIf eSymbolType = enuSymbolType.enuSymbolTypeOption Then
                     dMargin = mdtOrders.Rows(i)("Margin")
                     If dMargin > 0 Then
                         nQuantity = CType(Math.Floor((fPercentBP * dAcctValue / 100 / dMargin)), Integer)

@@ -11,6 +11,7 @@ Public Class frmDataPeriodsAdd
     ''' True for real-time data, set either from the EOD flag or from a real-time profile.
     ''' </summary>
     Private mbRT As Boolean
+    Private maoPeriods() As CPeriod
     ''' <summary>
     ''' When True, the bar count stays at 5000 and option or base changes do not reset it.
     ''' </summary>
@@ -43,7 +44,7 @@ Public Class frmDataPeriodsAdd
         ' A real-time profile overrides the EOD flag, so mbRT can be True even when bEODData is
         ' True.
         If Not goProfile Is Nothing Then
-            If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+            If goProfile.ProfileMode = enuProfileMode.enuRT Then
                 mbRT = True
             End If
         End If
@@ -115,7 +116,7 @@ Public Class frmDataPeriodsAdd
             ' profile still forces real-time.
             mbRT = Not (bEODData)
             If Not goProfile Is Nothing Then
-                If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+                If goProfile.ProfileMode = enuProfileMode.enuRT Then
                     mbRT = True
                 End If
             End If
@@ -153,39 +154,39 @@ Public Class frmDataPeriodsAdd
             ' clears the type choice.
             Select Case True
                 Case optDaily.Checked
-                    oPeriod.Initialize(enuPeriodicity.Daily, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodDaily, _
                                        CShort(txtDayCompression.Text), _
-                                       enuPeriodicity.Daily, _
+                                       enuPeriodicity.enuPeriodDaily, _
                                        CShort(txtDayCompression.Text), _
                                        "")
                 Case optWeekly.Checked
-                    oPeriod.Initialize(enuPeriodicity.Weekly, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodWeekly, _
                                          CShort(txtWeekCompression.Text), _
-                                         enuPeriodicity.Weekly, _
+                                         enuPeriodicity.enuPeriodWeekly, _
                                          CShort(txtWeekCompression.Text), _
                                          "")
                 Case optMonthly.Checked
-                    oPeriod.Initialize(enuPeriodicity.Monthly, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodMonthly, _
                                          1, _
-                                         enuPeriodicity.Monthly, _
+                                         enuPeriodicity.enuPeriodMonthly, _
                                          1, _
                                          "")
                 Case optMinute.Checked
-                    oPeriod.Initialize(enuPeriodicity.Minutes, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodMinutes, _
                                                CShort(txtMinCompression.Text), _
-                                               enuPeriodicity.Minutes, _
+                                               enuPeriodicity.enuPeriodMinutes, _
                                                CShort(txtMinCompression.Text), _
                                                "")
                 Case optPriceBreak.Checked
                     'Base periodicity/compression should be used for BasedOn Timeframe
                     'Periodicity/Compression is fixed at Calculated
-                    oPeriod.Initialize(enuPeriodicity.PriceBreak3Line, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodThreeLineBreak, _
                                        CPeriod.CodeCompression(Me.BaseTimeframe.Periodicity, Me.BaseTimeframe.Compression), _
                                        Me.BaseTimeframe.Periodicity, _
                                        Me.BaseTimeframe.Compression, _
                                        "")
                 Case optHeikinAshi.Checked
-                    oPeriod.Initialize(enuPeriodicity.HeikinAshi, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodHeikinAshi, _
                                        CPeriod.CodeCompression(Me.BaseTimeframe.Periodicity, Me.BaseTimeframe.Compression), _
                                        Me.BaseTimeframe.Periodicity, _
                                        Me.BaseTimeframe.Compression, _
@@ -193,29 +194,29 @@ Public Class frmDataPeriodsAdd
                 ' The compression holds the tick count and the base is fixed at 1 minute.
                 ' ValidData caps the count at 10000, which is inside Short range.
                 Case optTicks.Checked
-                    oPeriod.Initialize(enuPeriodicity.Ticks, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodTicks, _
                                                CShort(txtNumTicks.Text), _
-                                               enuPeriodicity.Minutes, _
+                                               enuPeriodicity.enuPeriodMinutes, _
                                                1, _
                                                "")
 
                 Case optRangeBar.Checked
-                    oPeriod.Initialize(enuPeriodicity.Range, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodRange, _
                         CodeCompression(cmbRangeParamType, CSng(txtParamRange.Text), False), _
                         BaseTimeframe.Periodicity, BaseTimeframe.Compression, _
                         GetParamTypeParameters(txtParamRange, cmbRangeParamType, txtRangeATRPeriods, Nothing, optUpdateOnTicks))
 
                 Case optVolumeBased.Checked
                     ' The True flag makes the Shares unit encode compression 1.
-                    oPeriod.Initialize(enuPeriodicity.VolumeBased, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodVolume, _
                         CodeCompression(cmbVolumeBasedParamType, CSng(txtParamVolumeBased.Text), True), BaseTimeframe.Periodicity, BaseTimeframe.Compression, _
                         GetParamTypeParameters(txtParamVolumeBased, cmbVolumeBasedParamType, txtVolumeBasedPeriods, Nothing, optUpdateOnTicks))
                 Case optRenko.Checked
-                    oPeriod.Initialize(enuPeriodicity.Renko, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodRenko, _
                         CodeCompression(cmbRenkoParamType, CSng(txtParamRenko.Text), False), BaseTimeframe.Periodicity, BaseTimeframe.Compression, _
                         GetParamTypeParameters(txtParamRenko, cmbRenkoParamType, txtRenkoATRPeriods, Nothing, optUpdateOnTicks))
                 Case optPointAndFigure.Checked
-                    oPeriod.Initialize(enuPeriodicity.PointAndFigure, _
+                    oPeriod.Initialize(enuPeriodicity.enuPeriodPointAndFigure, _
                         CodeCompression(cmbPointAndFigureParamType, CSng(txtParamPointAndFigure.Text), False), BaseTimeframe.Periodicity, BaseTimeframe.Compression, _
                         GetParamTypeParameters(txtParamPointAndFigure, cmbPointAndFigureParamType, txtPointAndFigureATRPeriods, txtReversalBoxes, optUpdateOnTicks))
 
@@ -258,7 +259,7 @@ Public Class frmDataPeriodsAdd
 
         Try
             If optDaily.Checked = True Then
-                UpdateUI(enuPeriodicity.Daily)
+                UpdateUI(enuPeriodicity.enuPeriodDaily)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -272,7 +273,7 @@ Public Class frmDataPeriodsAdd
 
         Try
             If optWeekly.Checked = True Then
-                UpdateUI(enuPeriodicity.Weekly)
+                UpdateUI(enuPeriodicity.enuPeriodWeekly)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -286,7 +287,7 @@ Public Class frmDataPeriodsAdd
 
         Try
             If optMonthly.Checked = True Then
-                UpdateUI(enuPeriodicity.Monthly)
+                UpdateUI(enuPeriodicity.enuPeriodMonthly)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -300,7 +301,7 @@ Public Class frmDataPeriodsAdd
 
         Try
             If optMinute.Checked = True Then
-                UpdateUI(enuPeriodicity.Minutes)
+                UpdateUI(enuPeriodicity.enuPeriodMinutes)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -319,7 +320,7 @@ Public Class frmDataPeriodsAdd
             InitializeBasePeriodCombo(maoPeriods, False)
 
             If optPriceBreak.Checked = True Then
-                UpdateUI(enuPeriodicity.PriceBreak3Line)
+                UpdateUI(enuPeriodicity.enuPeriodThreeLineBreak)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -338,14 +339,14 @@ Public Class frmDataPeriodsAdd
 
         Try
             If Not goProfile Is Nothing Then
-                If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+                If goProfile.ProfileMode = enuProfileMode.enuRT Then
                     mbRT = True
                 End If
             End If
             InitializeBasePeriodCombo(maoPeriods, mbRT)
 
             If optRangeBar.Checked = True Then
-                UpdateUI(enuPeriodicity.Range)
+                UpdateUI(enuPeriodicity.enuPeriodRange)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -358,14 +359,14 @@ Public Class frmDataPeriodsAdd
 
         Try
             If Not goProfile Is Nothing Then
-                If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+                If goProfile.ProfileMode = enuProfileMode.enuRT Then
                     mbRT = True
                 End If
             End If
             InitializeBasePeriodCombo(maoPeriods, mbRT)
 
             If optVolumeBased.Checked = True Then
-                UpdateUI(enuPeriodicity.VolumeBased)
+                UpdateUI(enuPeriodicity.enuPeriodVolume)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -379,14 +380,14 @@ Public Class frmDataPeriodsAdd
 
         Try
             If Not goProfile Is Nothing Then
-                If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+                If goProfile.ProfileMode = enuProfileMode.enuRT Then
                     mbRT = True
                 End If
             End If
             InitializeBasePeriodCombo(maoPeriods, mbRT)
 
             If optRenko.Checked = True Then
-                UpdateUI(enuPeriodicity.Renko)
+                UpdateUI(enuPeriodicity.enuPeriodRenko)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -401,7 +402,7 @@ Public Class frmDataPeriodsAdd
             InitializeBasePeriodCombo(maoPeriods, False)
 
             If optHeikinAshi.Checked = True Then
-                UpdateUI(enuPeriodicity.HeikinAshi)
+                UpdateUI(enuPeriodicity.enuPeriodHeikinAshi)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -415,14 +416,14 @@ Public Class frmDataPeriodsAdd
 
         Try
             If Not goProfile Is Nothing Then
-                If goProfile.ProfileMode = enuProfileMode.enuProfileModeRealTime Then
+                If goProfile.ProfileMode = enuProfileMode.enuRT Then
                     mbRT = True
                 End If
             End If
             InitializeBasePeriodCombo(maoPeriods, mbRT)
 
             If optPointAndFigure.Checked = True Then
-                UpdateUI(enuPeriodicity.PointAndFigure)
+                UpdateUI(enuPeriodicity.enuPeriodPointAndFigure)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -436,7 +437,7 @@ Public Class frmDataPeriodsAdd
 
         Try
             If optTicks.Checked = True Then
-                UpdateUI(enuPeriodicity.Ticks)
+                UpdateUI(enuPeriodicity.enuPeriodTicks)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDesc)
@@ -600,17 +601,17 @@ Public Class frmDataPeriodsAdd
     '''<summary>Update periods on screen based off of tiemeframe selected</summary>
     Private Sub UpdateUI(ByVal nPeriodicity As ZenveLor.enuPeriodicity)
 
-        txtMinCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.Minutes)
+        txtMinCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodMinutes)
         lblMinutes.Enabled = txtMinCompression.Enabled
 
-        txtDayCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.Daily)
+        txtDayCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodDaily)
         lblDays.Enabled = txtDayCompression.Enabled
 
-        txtWeekCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.Weekly)
+        txtWeekCompression.Enabled = (nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodWeekly)
         lblWeeks.Enabled = txtWeekCompression.Enabled
 
         ' Only the minute box switches its back colour. The day and week boxes keep theirs.
-        If nPeriodicity = enuPeriodicity.Minutes Then
+        If nPeriodicity = enuPeriodicity.enuPeriodMinutes Then
             Me.txtMinCompression.BackColor = System.Drawing.Color.White
         Else
             txtMinCompression.BackColor = Me.BackColor
@@ -629,20 +630,20 @@ Public Class frmDataPeriodsAdd
 
         If Not mbStrategyWizard Then
             Select Case nPeriodicity
-                Case ZenveLor.enuPeriodicity.Daily : txtNumBars.Text = "250"
-                Case ZenveLor.enuPeriodicity.Weekly : txtNumBars.Text = "50"
-                Case ZenveLor.enuPeriodicity.Monthly : txtNumBars.Text = "15"
-                Case ZenveLor.enuPeriodicity.Minutes : txtNumBars.Text = "500"
+                Case ZenveLor.enuPeriodicity.enuPeriodDaily : txtNumBars.Text = "250"
+                Case ZenveLor.enuPeriodicity.enuPeriodWeekly : txtNumBars.Text = "50"
+                Case ZenveLor.enuPeriodicity.enuPeriodMonthly : txtNumBars.Text = "15"
+                Case ZenveLor.enuPeriodicity.enuPeriodMinutes : txtNumBars.Text = "500"
                 ' Derived types default to the base's MinRecs, which needs a selected base item.
-                Case ZenveLor.enuPeriodicity.Range, ZenveLor.enuPeriodicity.PointAndFigure, ZenveLor.enuPeriodicity.Renko, ZenveLor.enuPeriodicity.VolumeBased, ZenveLor.enuPeriodicity._Custom, ZenveLor.enuPeriodicity._CustomDaily, ZenveLor.enuPeriodicity.PriceBreak3Line, ZenveLor.enuPeriodicity.HeikinAshi : txtNumBars.Text = BaseTimeframe.MinRecs.ToString
-                Case ZenveLor.enuPeriodicity.Ticks : txtNumBars.Text = "500"
+                Case ZenveLor.enuPeriodicity.enuPeriodRange, ZenveLor.enuPeriodicity.enuPeriodPointAndFigure, ZenveLor.enuPeriodicity.enuPeriodRenko, ZenveLor.enuPeriodicity.enuPeriodVolume, ZenveLor.enuPeriodicity.enuPeriodInvalid, ZenveLor.enuPeriodicity.enuPeriodDaily, ZenveLor.enuPeriodicity.enuPeriodThreeLineBreak, ZenveLor.enuPeriodicity.enuPeriodHeikinAshi : txtNumBars.Text = BaseTimeframe.MinRecs.ToString
+                Case ZenveLor.enuPeriodicity.enuPeriodTicks : txtNumBars.Text = "500"
             End Select
         End If
         lblBasedOn.Enabled = CPeriod.IsCalculated(nPeriodicity)
         cmbBasedOnTimeframe.Enabled = lblBasedOn.Enabled
         ' lblBasedOn is enabled only for calculated periodicities. Update On is therefore enabled
         ' only for derived types other than 3-Line Break and Heikin-Ashi.
-        lblUpdateOn.Enabled = nPeriodicity <> enuPeriodicity.PriceBreak3Line AndAlso nPeriodicity <> enuPeriodicity.HeikinAshi AndAlso lblBasedOn.Enabled
+        lblUpdateOn.Enabled = nPeriodicity <> enuPeriodicity.enuPeriodThreeLineBreak AndAlso nPeriodicity <> enuPeriodicity.enuPeriodHeikinAshi AndAlso lblBasedOn.Enabled
         optUpdateOnTicks.Enabled = lblUpdateOn.Enabled
         optUpdateOnFullBars.Enabled = lblUpdateOn.Enabled
     End Sub
@@ -668,7 +669,7 @@ Public Class frmDataPeriodsAdd
                 And optVolumeBased.Checked = False _
                 And optPointAndFigure.Checked = False _
                 And optHeikinAshi.Checked = False Then
-            MsgBox(TL("Please select a type of period to add"), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+            MsgBox(TL("Please select a type of period to add"), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
             Return False
         End If
 
@@ -677,7 +678,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a numeric value for the compression."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtMinCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -689,7 +690,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a number between 1 and 999."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtMinCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -698,7 +699,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a numeric value for the compression."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtDayCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -708,7 +709,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a number between 1 and 100."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtDayCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -717,7 +718,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a numeric value for the compression."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtWeekCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -727,7 +728,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid compression. Please enter a number between 1 and 10."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtWeekCompression.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -737,7 +738,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number of ticks. Please enter a numeric value for the number of ticks."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtNumTicks.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -746,7 +747,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number of ticks. Please enter a numeric value between 0 and 10000."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtNumTicks.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -755,7 +756,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number of shares. Please enter a numeric value for the number of shares."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtParamVolumeBased.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -764,7 +765,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number of shares. Please enter a numeric value between 0 and 1000."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtParamVolumeBased.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -773,7 +774,7 @@ Public Class frmDataPeriodsAdd
                 ReDim asMsgParms(1)
                 asMsgParms(0) = txtVolumeBasedPeriods.Text
                 asMsgParms(1) = cmbVolumeBasedParamType.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -782,7 +783,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Volume ATR periods. Please enter a positive number"
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtVolumeBasedPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -792,7 +793,7 @@ Public Class frmDataPeriodsAdd
                 ReDim asMsgParms(1)
                 asMsgParms(0) = txtParamRenko.Text
                 asMsgParms(1) = cmbRenkoParamType.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -802,7 +803,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number of shares. Please enter a numeric value between 0 and 1000."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtParamRenko.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -810,7 +811,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Renko ATR periods. Please enter a numeric value."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtRenkoATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -819,7 +820,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Renko ATR periods. Please enter a positive number"
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtRenkoATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -829,7 +830,7 @@ Public Class frmDataPeriodsAdd
                 ReDim asMsgParms(1)
                 asMsgParms(0) = txtParamPointAndFigure.Text
                 asMsgParms(1) = cmbPointAndFigureParamType.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -837,7 +838,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Point & Figure. Please enter a numeric value between 0 and 1000."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtParamPointAndFigure.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -845,7 +846,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Point & Figure ATR periods. Please enter a numeric value."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtPointAndFigureATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -854,7 +855,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Point & Figure ATR periods. Please enter a positive number"
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtPointAndFigureATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -862,7 +863,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Point & Figure ATR reversal boxes. Please enter a numeric value."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtReversalBoxes.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -870,7 +871,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Point & Figure ATR reversal boxes. Please enter a positive number"
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtReversalBoxes.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -880,7 +881,7 @@ Public Class frmDataPeriodsAdd
                 ReDim asMsgParms(1)
                 asMsgParms(0) = txtParamRange.Text
                 asMsgParms(1) = cmbRangeParamType.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -888,7 +889,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid range. Please enter a numeric value between 0 and 1000."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtParamRange.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -896,7 +897,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Range ATR periods. Please enter a numeric value."
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtRangeATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -904,7 +905,7 @@ Public Class frmDataPeriodsAdd
                 sMsg = "'%1' is not a valid number for Range ATR periods. Please enter a positive number"
                 ReDim asMsgParms(0)
                 asMsgParms(0) = txtRangeATRPeriods.Text
-                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+                MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
                 Return False
             End If
@@ -914,33 +915,33 @@ Public Class frmDataPeriodsAdd
         ' receives the base timeframe's periodicity and compression.
         Select Case True
             Case optDaily.Checked
-                oPeriod.Initialize(enuPeriodicity.Daily, _
+                oPeriod.Initialize(enuPeriodicity.enuPeriodDaily, _
                                    CShort(txtDayCompression.Text), _
-                                   enuPeriodicity.Daily, _
+                                   enuPeriodicity.enuPeriodDaily, _
                                    CShort(txtDayCompression.Text), _
                                    "")
             Case optWeekly.Checked
-                oPeriod.Initialize(enuPeriodicity.Weekly, _
+                oPeriod.Initialize(enuPeriodicity.enuPeriodWeekly, _
                                      CShort(txtWeekCompression.Text), _
-                                     enuPeriodicity.Weekly, _
+                                     enuPeriodicity.enuPeriodWeekly, _
                                      CShort(txtWeekCompression.Text), _
                                      "")
             Case optMonthly.Checked
-                oPeriod.Initialize(enuPeriodicity.Monthly, _
+                oPeriod.Initialize(enuPeriodicity.enuPeriodMonthly, _
                                      1, _
-                                     enuPeriodicity.Monthly, _
+                                     enuPeriodicity.enuPeriodMonthly, _
                                      1, _
                                      "")
             Case optMinute.Checked
-                oPeriod.Initialize(enuPeriodicity.Minutes, _
+                oPeriod.Initialize(enuPeriodicity.enuPeriodMinutes, _
                                            CShort(txtMinCompression.Text), _
-                                           enuPeriodicity.Minutes, _
+                                           enuPeriodicity.enuPeriodMinutes, _
                                            CShort(txtMinCompression.Text), _
                                            "")
             Case optTicks.Checked
-                oPeriod.Initialize(enuPeriodicity.Ticks, _
+                oPeriod.Initialize(enuPeriodicity.enuPeriodTicks, _
                                            1, _
-                                           enuPeriodicity.Ticks, _
+                                           enuPeriodicity.enuPeriodTicks, _
                                            1, _
                                            "")
             ' Every derived type lands here and needs a selected base.
@@ -952,7 +953,7 @@ Public Class frmDataPeriodsAdd
             sMsg = "'%1' is not a valid. Please enter a numeric value for the number of bars to load."
             ReDim asMsgParms(0)
             asMsgParms(0) = txtNumBars.Text
-            MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+            MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
             Return False
         End If
@@ -966,21 +967,21 @@ Public Class frmDataPeriodsAdd
             ReDim asMsgParms(1)
             asMsgParms(0) = txtNumBars.Text
             asMsgParms(1) = Format(nMaxNumBarsAllowed)
-            MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, TL("Invalid data"))
+            MsgBox(TL(sMsg, asMsgParms), MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, TL("Invalid data"))
 
             Return False
         End If
 
         'the max bars loaded is 2000
         If nNumBars > 2000 Then
-            MsgBox("The max bars loaded is 2000", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _
+            MsgBox("The max bars loaded is 2000", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, _
                                "Max Number of bars loaded")
             Return False
         End If
 
         'monthly - the max bars loaded is 250
         If optMonthly.Checked AndAlso nNumBars > 250 Then
-            MsgBox("The max bars loaded is 250 for Monthly timeframe", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, _
+            MsgBox("The max bars loaded is 250 for Monthly timeframe", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, _
                                "Max Number of bars loaded")
             Return False
         End If
@@ -1093,7 +1094,7 @@ Public Class frmDataPeriodsAdd
         If bIncludeTicks Then
             ' Ticks with compression 1 on a 1-minute base, matching the base used for the Ticks
             ' option in GetPeriod.
-            oPeriod = New CPeriod(enuPeriodicity.Ticks, 1, enuPeriodicity.Minutes, 1, String.Empty)
+            oPeriod = New CPeriod(enuPeriodicity.enuPeriodTicks, 1, enuPeriodicity.enuPeriodMinutes, 1, String.Empty)
             cmbBasedOnTimeframe.Items.Add(New ListItem(oPeriod, CPeriod.GetDescription(oPeriod, CPeriod.enuCPeriodDescription.enuNiceCaseTL)))
         End If
 

@@ -45,17 +45,17 @@ Public Class frmPlottable
 
             'Set the form caption
             Select Case oPlottable.PlotType
-                Case enuPlotType.SIGNALS
+                Case enuPlotType.enuPlotTypeIndicator
                     ' TL receives the whole joined caption, so "Edit Heatmap Properties" and "Edit
                     ' Indicator Properties" are each looked up as a separate string.
                     Me.Text = TL("Edit " & CStr(IIf(oPlottable.HeatMap, "Heatmap", "Indicator")) & " Properties")
-                Case enuPlotType.STOPS
+                Case enuPlotType.enuPlotTypeStops
                     Me.Text = TL("Edit Stop Properties")
-                Case enuPlotType.SYSTEMS
+                Case enuPlotType.enuPlotTypeSystem
                     Me.Text = TL("Edit System Properties")
-                Case enuPlotType.PATTERNS
+                Case enuPlotType.enuPlotTypePatterns
                     Me.Text = TL("Edit Pattern Properties")
-                Case enuPlotType.MEASUREMENTS
+                Case enuPlotType.enuPlotTypeMeasurement
                     Me.Text = TL("Edit Measurement Properties")
                 ' Any other plot type falls back to a generic caption.
                 Case Else

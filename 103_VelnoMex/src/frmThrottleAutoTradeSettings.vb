@@ -37,11 +37,11 @@ Public Class frmThrottleAutoTradeSettings
 
             'populate order types
             Me.mlistDefaultOrderTypes = New List(Of IOrder.enuOrderType)
-            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.OT_LO)
-            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.OT_LOO)
-            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.OT_LOC)
-            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.OT_MO)
-            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.OT_RL)
+            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.enuLimit)
+            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.enuLimitOpen)
+            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.enuLimitClose)
+            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.enuMarket)
+            mlistDefaultOrderTypes.Add(IOrder.enuOrderType.enuReserve)
 
             For Each ot As IOrder.enuOrderType In Me.mlistDefaultOrderTypes
                 Me.cmbDefaultOrderTypes.Items.Add(COrderUtils.OrderTypeToString(ot))
@@ -55,8 +55,8 @@ Public Class frmThrottleAutoTradeSettings
 
             'populate tifs
             Me.mlistDefaultOrderTIFs = New List(Of IOrder.enuTimeInForce)
-            Me.mlistDefaultOrderTIFs.Add(IOrder.enuTimeInForce.TIF_DAY)
-            Me.mlistDefaultOrderTIFs.Add(IOrder.enuTimeInForce.TIF_GTC)
+            Me.mlistDefaultOrderTIFs.Add(IOrder.enuTimeInForce.enuDay)
+            Me.mlistDefaultOrderTIFs.Add(IOrder.enuTimeInForce.enuGTC)
 
             For Each tif As IOrder.enuTimeInForce In Me.mlistDefaultOrderTIFs
                 Me.cmbDefaultOrderTIF.Items.Add(COrderUtils.OrderTIFToString(tif))

@@ -67,8 +67,8 @@ Public Class frmThrottleBase
             mdStartTime = New DateTime(1970, 1, 2).AddHours(8).AddMinutes(30)
             mdEndTime = New DateTime(1970, 1, 2).AddHours(15).AddMinutes(-5)
             mbCloseRTTrades = False
-            mnOrderType = IOrder.enuOrderType.MarketOnOpen
-            mnOrderTIF = IOrder.enuTimeInForce.Day
+            mnOrderType = IOrder.enuOrderType.enuMarketOpen
+            mnOrderTIF = IOrder.enuTimeInForce.enuDay
 
             ' The field starts as False, but a missing key here yields True.
             mbSubmitBeforeMarketOpen = modUtilityMain.goGlobals.goIni.LoadData(msIniSection, "SubmitBeforeMarketOpen", True)
@@ -121,10 +121,10 @@ Public Class frmThrottleBase
             ' stored profile name matched no folder.
             msSettings = CStr(cmbName.SelectedItem)
 
-            chkEnableAutoSIM.Enabled = (goGlobals.Mode = enuMode.Simulation)
-            chkEnableAutoTrade.Enabled = (goGlobals.Mode <> enuMode.Simulation)
+            chkEnableAutoSIM.Enabled = (goGlobals.Mode = enuMode.SIMULATION_MODE)
+            chkEnableAutoTrade.Enabled = (goGlobals.Mode <> enuMode.SIMULATION_MODE)
 
-            If goGlobals.Mode = enuMode.Simulation Then
+            If goGlobals.Mode = enuMode.SIMULATION_MODE Then
                 lblMode.Text = "Mode: Simulation"
             Else
                 lblMode.Text = "Mode: Real Mode"
@@ -255,13 +255,13 @@ Public Class frmThrottleBase
             ' passed them. Bi-weekly is Weekly with compression 2.
             Select Case TimeframeDayOfWeekValue.ToLower
                 Case "weekly"
-                    nSwitchingPeriodicity = enuPeriodicity.Weekly
+                    nSwitchingPeriodicity = enuPeriodicity.enuPeriodWeekly
                     nSwitchingCompression = 1
                 Case "bi-weekly"
-                    nSwitchingPeriodicity = enuPeriodicity.Weekly
+                    nSwitchingPeriodicity = enuPeriodicity.enuPeriodWeekly
                     nSwitchingCompression = 2
                 Case "monthly"
-                    nSwitchingPeriodicity = enuPeriodicity.Monthly
+                    nSwitchingPeriodicity = enuPeriodicity.enuPeriodMonthly
                     nSwitchingCompression = 1
             End Select
 
@@ -627,7 +627,7 @@ Public Class frmThrottleBase
         Const ksPROCEDURE As String = "chkEnableAutoSIM_CheckedChanged"
         Dim sNativeStack As String = String.Empty
         Try
-            If goGlobals.Mode <> enuMode.Simulation Then
+            If goGlobals.Mode <> enuMode.SIMULATION_MODE Then
                 cmdTrade.Enabled = True
                 Exit Sub
             End If
@@ -685,18 +685,18 @@ Public Class frmThrottleBase
 
             ' The timer acts only in live mode, only while the form is visible, and only once a
             ' trade plan manager and data provider exist.
-            If goGlobals.Mode = enuMode.Simulation OrElse goGlobals.Mode = enuMode.Replay Then Exit Sub
+            If goGlobals.Mode = enuMode.SIMULATION_MODE OrElse goGlobals.Mode = enuMode.GAME_MODE Then Exit Sub
             If Not Me.Visible Then Exit Sub
             If goBrokerManager.TradePlanManager Is Nothing Then Exit Sub
             If moDP Is Nothing Then Exit Sub
 
             Try
                 dtNow = Now
-                bIsIntraday = (goGlobals.MainPeriodicity = enuPeriodicity.Minutely OrElse goGlobals.MainPeriodicity = enuPeriodicity.Hourly OrElse goGlobals.MainPeriodicity = enuPeriodicity.NonPeriodic OrElse goGlobals.MainPeriodicity = enuPeriodicity.Tick)
+                bIsIntraday = (goGlobals.MainPeriodicity = enuPeriodicity.enuPeriodMinutes OrElse goGlobals.MainPeriodicity = enuPeriodicity.enuPeriodMinutes OrElse goGlobals.MainPeriodicity = enuPeriodicity.enuPeriodInvalid OrElse goGlobals.MainPeriodicity = enuPeriodicity.enuPeriodTicks)
 
                 bIsTradingTime = False
 
-                Dim LastBarInDB As Date = goWorld.DataLastBar(enuPeriodicity.Minutely, 1)
+                Dim LastBarInDB As Date = goWorld.DataLastBar(enuPeriodicity.enuPeriodMinutes, 1)
                 ' The bar date is logged at most once every 30 seconds, not every second.
                 If (Now - dtLastLogTime) > New TimeSpan(0, 0, 30) Then
                     dtLastLogTime = Now

@@ -452,13 +452,13 @@ Partial Public Module modFuturesUtils
             ' Reads the first six characters as two three-letter codes, ignoring case, e.g.
             ' "EURUSD" with "usd" gives Second. Anything past the sixth character is ignored.
             If sCrossRate.Length < 6 Then
-                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorNone
+                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyNotPresent
             ElseIf String.Compare(sCrossRate.Substring(3, 3), sGlobalCurrency, True) = 0 Then
-                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorSecond
+                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter
             ElseIf String.Compare(sCrossRate.Substring(0, 3), sGlobalCurrency, True) = 0 Then
-                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorFirst
+                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyBase
             Else
-                Return enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorWrongAssigned
+                Return enuGlobalCurrencyIndicator.enuInvalid
             End If
         Catch ex As Exception When modOTError.FilterNativeException _
                                     (System.Runtime.InteropServices.Marshal.GetExceptionPointers, sTmp)

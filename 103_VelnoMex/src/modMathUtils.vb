@@ -83,7 +83,7 @@ Public Module modMathUtils
 
     End Function
 
-    Public Function CompareDoubles(ByVal dValue1 As Double, ByVal dValue2 As Double, ByVal dPrecision As Double) As Integer
+    Public Function CompareDoubles(ByVal dValue1 As Double, ByVal dValue2 As Double, Optional ByVal dPrecision As Double = 0) As Integer
 
         Dim sNatErrMsg As String = String.Empty
 

@@ -146,7 +146,7 @@ Partial Public Module modOptionsUtils
             '*** earliest expiration date and the highest and lowest strikes
             '*** for that date
             For nPositionInfoIndex As Integer = 0 To colPositions.Count - 1
-                If colPositions.Item(nPositionInfoIndex).SymbolType = enuSymbolType.Option Then
+                If colPositions.Item(nPositionInfoIndex).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     If dtearliest = New Date(621355968000000000) OrElse colPositions.Item(nPositionInfoIndex).Contract.ExpirationDate < dtearliest Then
                         dtearliest = colPositions.Item(nPositionInfoIndex).Contract.ExpirationDate
                     End If
@@ -337,19 +337,19 @@ Partial Public Module modOptionsUtils
 
             If dExpirationDate.Date = MakeMonthThirdSaturday(dExpirationDate).Date _
                 OrElse dExpirationDate.Date = MakeMonthThirdWeekday(dExpirationDate, DayOfWeek.Friday).Date Then
-                Return enuOptionType.Monthly
+                Return enuOptionType.enuRegular
 
             ElseIf dExpirationDate.Date = MakeQuarterLastTradingDay(dExpirationDate).Date Then
-                Return enuOptionType.Quarterly
+                Return enuOptionType.enuQuarterly
 
             ElseIf dExpirationDate.DayOfWeek = DayOfWeek.Friday OrElse dExpirationDate.DayOfWeek = DayOfWeek.Thursday Then
-                Return enuOptionType.Weekly
+                Return enuOptionType.enuWeekly
 
             ElseIf dExpirationDate.DayOfWeek = DayOfWeek.Wednesday Then
-                Return enuOptionType.Monthly
+                Return enuOptionType.enuRegular
 
             Else
-                Return enuOptionType.None
+                Return enuOptionType.enuUnknown
 
             End If
 
@@ -692,7 +692,7 @@ Partial Public Module modOptionsUtils
             End If
 
             'Determine the end of when we will have options
-            If goGlobals.Mode = enuMode.Historical OrElse goGlobals.Mode = enuMode.Fastback Then
+            If goGlobals.Mode = enuMode.LAB_MODE OrElse goGlobals.Mode = enuMode.LAB_MODE Then
                 'Six months from today's date
                 dMaxDate = MakeMonthThirdSaturday(goGlobals.OT_Now.AddMonths(6))
             Else
@@ -1086,12 +1086,12 @@ Partial Public Module modOptionsUtils
             ' Pricing needs a daily bar and its ATR, so any other periodicity or compression is
             ' mapped to the daily DP's record for the same date. When no matching record exists,
             ' False is returned and fPrice is left untouched.
-            If oDP.Periodicity = enuPeriodicity.Daily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 oDPDaily = oDP
                 nRecDaily = nRec
             Else
                 'Make sure we have a daily DP
-                oDPDaily = oDP.GetDP(enuDPConfirmation.Standard, enuPeriodicity.Daily, 1)
+                oDPDaily = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
                 nRecDaily = oDPDaily.FindRecordByDate(oDP.Date(nRec))
                 If nRecDaily < 0 Then
                     Return False
@@ -1144,7 +1144,7 @@ Partial Public Module modOptionsUtils
                 '*** 1 standard deviation (1 week of movement).  Do a linear search to see we can get
                 '*** a solution greater than the 1 standard deviation price from fPrice0
                 For nIndex As Integer = 0 To colPositions.Count - 1
-                    If colPositions(nIndex).SymbolType = enuSymbolType.Option Then
+                    If colPositions(nIndex).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         fPriceCurrentUp = colPositions(nIndex).Contract.StrikePrice
                         dPositionValuCurrent = CTradeStats.PositionValueWithIV(colPositions, nRecDaily, fIVMultiplier, _
                                                                                oDPDaily.Date(nRecDaily), dTargetDate, dMultiplierDate, _

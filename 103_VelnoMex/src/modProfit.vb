@@ -535,7 +535,7 @@ Public Module modProfit
                 End If
 
                 ' Use last known margin until next trade
-                If oProfitData.SymbolType = enuSymbolType.enuFuture Then
+                If oProfitData.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
                     ' For futures the capital base is the full contract value: entry 100 with
                     ' PriceFactor 50 gives 5000, so a 2-point gain worth 100 is 2%.
                     fMargin = fPriceEntry * oProfitData.PriceFactor
@@ -561,13 +561,13 @@ Public Module modProfit
                 End If
 
                 ' Adjust the profit for forex type positions
-                If oProfitData.SymbolType = enuSymbolType.enuForex Then
+                If oProfitData.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     Dim fNumPips As Double
                     Dim fValuePerPip As Double
                     ' Example for this branch: Pip 0.0001, PriceFactor 100000, entry 1.1000, exit
                     ' 1.1050 and a sign of 1 give about 50 pips worth 10 each, a gross of about
                     ' 500.
-                    If (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorBase) Then
+                    If (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyBase) Then
                         ' We are buying base and selling counter; therefore, we want the exchange rate of our pip.
                         fValuePerPip = oProfitData.Pip * oProfitData.PriceFactor
 
@@ -575,7 +575,7 @@ Public Module modProfit
                         fNumPips = (fPriceExit - fPriceEntry) * nSigSign / oProfitData.Pip
                         ' Get the net profit in our currency.
                         Me.fGross = fValuePerPip * fNumPips
-                    ElseIf (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorCounter) Then
+                    ElseIf (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter) Then
                         ' We are selling counter currency for base currency.
                         fValuePerPip = oProfitData.Pip * oProfitData.PriceFactor / fPriceExit
 
@@ -715,16 +715,16 @@ Public Module modProfit
         Dim fTotalSlippage As Double
 
         Try
-            If oProfitData.SymbolType <> enuSymbolType.enuForex Then
+            If oProfitData.SymbolType <> enuSymbolType.enuSymbolTypeForex Then
 
                 Select Case tCommissions.nCalculationMethod
-                    Case enuCalculationMethod.enuPerDollar
+                    Case enuCalculationMethod.enuCalculationMethodPercent
                         ' Per-dollar rates are percentages. Entry 0.1, exit 0.1 and slippage 0.05
                         ' on values 1000 and 1100 give 1 + 1.1 + 0.5 = 2.6. Slippage is charged on
                         ' the entry value only.
                         fTotalCommissionsNoSlippage = (tCommissions.fEntryCommission / 100 * fEntryValue) + (tCommissions.fExitCommission / 100 * fExitValue)
                         fTotalSlippage = (tCommissions.fSlippage / 100 * fEntryValue)
-                    Case enuCalculationMethod.enuPerShare
+                    Case enuCalculationMethod.enuCalculationMethodNet
                         ' Per-share amounts are used as they are, with no quantity applied here.
                         ' Any other calculation method leaves both parts at 0.
                         fTotalCommissionsNoSlippage = tCommissions.fEntryCommission + tCommissions.fExitCommission
@@ -760,17 +760,17 @@ Public Module modProfit
         Dim fSlippage As Single
 
         Try
-            If oProfitData.SymbolType <> enuSymbolType.enuForex Then
+            If oProfitData.SymbolType <> enuSymbolType.enuSymbolTypeForex Then
 
                 Select Case tCommissions.nCalculationMethod
-                    Case enuCalculationMethod.enuPerDollar
+                    Case enuCalculationMethod.enuCalculationMethodPercent
                         If bEntry Then
                             fCommission = tCommissions.fEntryCommission / 100 * fPrice
                             fSlippage = tCommissions.fSlippage / 100 * fPrice
                         Else
                             fCommission = tCommissions.fExitCommission / 100 * fPrice
                         End If
-                    Case enuCalculationMethod.enuPerShare
+                    Case enuCalculationMethod.enuCalculationMethodNet
                         If bEntry Then
                             fCommission = tCommissions.fEntryCommission
                             fSlippage = tCommissions.fSlippage
@@ -816,11 +816,11 @@ Public Module modProfit
             ' Example: Spread 2, Pip 0.0001 and PriceFactor 100000 give 20 in this branch. The
             ' counter branch divides by the entry value, while the matching profit branch divides
             ' by the exit price.
-            If (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorBase) Then
+            If (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyBase) Then
                 ' Our slip is in our profit currency and it is a number of pips; therefore, convert it
                 ' to our currency.
                 fTotalCommissions = (oProfitData.Spread) * oProfitData.Pip * oProfitData.PriceFactor
-            ElseIf (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyIndicatorCounter) Then
+            ElseIf (oProfitData.CurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter) Then
                 ' Our slip is in our borrowed currency and it is a number of pips; therefore, convert it
                 ' to our currency.
                 fTotalCommissions = (oProfitData.Spread) * oProfitData.Pip * oProfitData.PriceFactor / fEntryValue

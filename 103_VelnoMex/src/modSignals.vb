@@ -353,13 +353,13 @@ Public Module modSignals
             ' with both XLONG and SHORT maps to enuSigXLong. Pending and order bits are ignored,
             ' and the result is 0 when none of the four bits is set.
             If nSig And SIG_LONG Then
-                SignalEnum = enuSignals.enuSigLong
+                SignalEnum = enuSignals.enuSignalsLong
             ElseIf nSig And SIG_XLONG Then
-                SignalEnum = enuSignals.enuSigXLong
+                SignalEnum = enuSignals.enuSignalsReinforcingLong
             ElseIf nSig And SIG_SHORT Then
-                SignalEnum = enuSignals.enuSigShort
+                SignalEnum = enuSignals.enuSignalsShort
             ElseIf nSig And SIG_XSHORT Then
-                SignalEnum = enuSignals.enuSigXShort
+                SignalEnum = enuSignals.enuSignalsReinforcingShort
             Else
                 SignalEnum = 0
             End If
@@ -375,9 +375,9 @@ Public Module modSignals
         Try
 
             If nSig And SIG_ORDER_ENTER_LONG Then  '-- test LONG bit
-                OrderSignal = enuSignals.enuSigLong
+                OrderSignal = enuSignals.enuSignalsLong
             ElseIf nSig And SIG_ORDER_ENTER_SHORT Then '-- test SHORT bit
-                OrderSignal = enuSignals.enuSigShort
+                OrderSignal = enuSignals.enuSignalsShort
             Else
                 OrderSignal = 0
             End If
@@ -524,51 +524,51 @@ Public Module modSignals
             Select Case eMask
                 Case 0 '-- ignore code zero
                     SigExitName = ""
-                Case enuStops.enuStopAndReverse
+                Case enuStops.enuStopReversing
                     SigExitName = TL("Reversing Signal")
-                Case enuStops.enuSystemDefined
+                Case enuStops.enuStopSystemDefined
                     SigExitName = TL("System-Defined")
-                Case enuStops.enuStopAndReverseLost
+                Case enuStops.enuStopFixedLoss
                     SigExitName = TL("Fixed Loss")
-                Case enuStops.enuPivotReverseLoss
+                Case enuStops.enuStopLossPivot
                     SigExitName = TL("Pivot Fixed Loss")
-                Case enuStops.enuInactivity
+                Case enuStops.enuStopInactivity
                     SigExitName = TL("Inactivity")
-                Case enuStops.enuStopAndReverseProfit
+                Case enuStops.enuStopFixedProfit
                     SigExitName = TL("Fixed Profit")
-                Case enuStops.enuPivotReverseProfit
+                Case enuStops.enuStopProfitPivot
                     SigExitName = TL("Pivot Profit")
-                Case enuStops.enuProfitTrailing
+                Case enuStops.enuStopProfitTrail
                     SigExitName = TL("Trailing Profit")
-                Case enuStops.enuBreakeven
+                Case enuStops.enuStopBreakEven
                     SigExitName = TL("Breakeven")
-                Case enuStops.enuReversalIndex
+                Case enuStops.enuStopTrailPivot
                     SigExitName = TL("Trailing Pivot")
-                Case enuStops.enuPlusPivot
+                Case enuStops.enuStopNextPivot
                     SigExitName = TL("Next Pivot Point")
-                Case enuStops.enuSystemData
+                Case enuStops.enuStopMovAvgXOver
                     SigExitName = TL("MA Crossover")
-                Case enuStops.enuMADataII
+                Case enuStops.enuStop2MovAvgXOver
                     SigExitName = TL("2MA Crossover")
-                Case enuStops.enuUserDefined
+                Case enuStops.enuStopUserDefined
                     SigExitName = TL("User Defined")
-                Case enuStops.enuPivot
+                Case enuStops.enuStopEights
                     SigExitName = TL("Rule of Eights")
-                Case enuStops.enuNBars
+                Case enuStops.enuStopNBar
                     SigExitName = TL("N-Bars")
-                Case enuStops.enuTBExit
+                Case enuStops.enuStopTimeBoundary
                     SigExitName = TL("Time Boundary")
-                Case enuStops.enuOptionExpiration
+                Case enuStops.enuStopOptionExpiration
                     SigExitName = TL("Option Expiration")
-                Case enuStops.enuPositionFixedLoss
+                Case enuStops.enuStopPositionFixedLoss
                     SigExitName = TL("Position Fixed Loss")
-                Case enuStops.enuPositionFixedProfit
+                Case enuStops.enuStopPositionFixedProfit
                     SigExitName = TL("Position Fixed Profit")
-                Case enuStops.enuPositionFixedTrailing
+                Case enuStops.enuStopPositionTrailing
                     SigExitName = TL("Position Fixed Trailing")
-                Case enuStops.enuOrdersBlock
+                Case enuStops.enuStopGENERATED
                     SigExitName = TL("Orders Block Generated")
-                Case enuStops.enuTradeplan
+                Case enuStops.enuStopTRADEPLAN
                     SigExitName = TL("Tradeplan Generated")
                 ' All five exit bits set is the in-trade marker, not an exit reason.
                 Case SIG_EXIT_MASK
@@ -951,16 +951,16 @@ Public Module modSignals
                         ' An exit code of &H1F0 is "In Trade" and enuStopAndReverse is a reversal,
                         ' so neither of them makes a pending exit. When an order-exit bit is
                         ' already present, the exit is reported as a cancel instead.
-                        If (lSignal And SIG_EXIT_MASK) <> 0 AndAlso (lSignal And SIG_EXIT_MASK) <> SIG_EXIT_MASK AndAlso (lSignal And SIG_EXIT_MASK) <> enuStops.enuStopAndReverse Then
+                        If (lSignal And SIG_EXIT_MASK) <> 0 AndAlso (lSignal And SIG_EXIT_MASK) <> SIG_EXIT_MASK AndAlso (lSignal And SIG_EXIT_MASK) <> enuStops.enuStopReversing Then
                             If (lSignal And SIG_ORDER_EXIT_MASK) = 0 Then
                                 Return CType(SIG_PENDING_EXIT, enuSignals)
                             Else
-                                Return enuSignals.enuSigCancel
+                                Return CType(SIG_ORDER_CANCELED, enuSignals)
                             End If
                         ElseIf (lSignal And SIG_ORDER_ENTER_MASK) = SIG_ORDER_ENTER_LONG Then
-                            Return enuSignals.enuSigLong
+                            Return enuSignals.enuSignalsLong
                         ElseIf (lSignal And SIG_ORDER_ENTER_MASK) = SIG_ORDER_ENTER_SHORT Then
-                            Return enuSignals.enuSigShort
+                            Return enuSignals.enuSignalsShort
                         Else
                             Return SignalEnum(lSignal)
                         End If

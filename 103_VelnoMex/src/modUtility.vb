@@ -38,7 +38,7 @@ Public Module modUtility
     'Public variables 
     '************************************************************************************************
 
-    Friend moDBEngine As DAO.DBEngine
+    Friend moDBEngine As DAO.DBEngine = New DAO.DBEngine
     Friend moDBResults As DAO.Database
     Friend moDBResultsDSS As DAO.Database ' Only for DSS use!
     Friend moConditionsMgr As ZenveLor.CConditionManager
@@ -53,12 +53,12 @@ Public Module modUtility
     Public Const DATE_EARLIEST As Date = #1/2/1970#
 
     ''' <summary>
-    ''' FindSystemTimeZoneById throws TimeZoneNotFoundException if the Windows zone "Eastern
-    ''' Standard Time" is not registered on the machine. That failure surfaces as a
-    ''' type-initialization error on first use of this module. The Windows ID covers both standard
-    ''' and daylight time.
+    ''' FindSystemTimeZoneById throws TimeZoneNotFoundException if the zone is not registered
+    ''' on the machine. That failure surfaces as a type-initialization error on first use of this
+    ''' module. The zone covers both standard and daylight time; Unix names it America/New_York,
+    ''' Windows "Eastern Standard Time".
     ''' </summary>
-    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time")
+    Friend moEasternTimeZone As TimeZoneInfo = TimeZoneInfo.FindSystemTimeZoneById(If(Environment.OSVersion.Platform = PlatformID.Unix, "America/New_York", "Eastern Standard Time"))
 
     'This is a variable that DSS uses to stop spamming multiple notifications 
     ' in the event log when a symbol fails to download price data.
@@ -159,8 +159,8 @@ Public Module modUtility
     Public Function goDBEngine() As DAO.DBEngine
         Dim e As String = String.Empty
         Try
-            ' Returns the Friend field as it stands. The value stays Nothing until code in this
-            ' assembly assigns moDBEngine.
+            ' Returns the Friend field as it stands: the engine created with the module, or the
+            ' one CUtility.SetDBEngine handed in.
             goDBEngine = moDBEngine
 
         Catch exc As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), e)

@@ -41,6 +41,16 @@ Public Module modUtilityMain
 
     Public goWorld As ZenveLor.IWorld
 
+    ''' <summary>
+    ''' The current profile; the program also hands it out as goWorld.
+    ''' </summary>
+    Public goProfile As CProfile
+
+    ''' <summary>
+    ''' Seconds an internet request may take (CInet takes the larger of this and its own).
+    ''' </summary>
+    Public gnInternetTimeout As Integer = 10
+
     Public goBrokerManager As ZenveLor.IBrokerManager
     Public goAlertManager As ZenveLor.IAlertManager
 

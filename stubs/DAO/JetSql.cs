@@ -670,6 +670,7 @@ namespace JetSqlite
 
         /// <summary>
         /// UPDATE a INNER JOIN b ON c SET a.x = ... WHERE w  ->  UPDATE a SET x = ... FROM b WHERE (c) AND (w);
+        /// UPDATE a, b SET a.x = ... WHERE w  ->  UPDATE a SET x = ... FROM b WHERE w;
         /// SET's targets lose their table name.
         /// </summary>
         static void Update(List<Tok> t, int f)
@@ -695,7 +696,24 @@ namespace JetSqlite
             }
             int join = -1;
             for (int i = f + 1; i < set; i++) if (t[i].Is("JOIN")) { join = i; break; }
-            if (join < 0) return;
+            if (join < 0)
+            {
+                // UPDATE a, b SET ... WHERE w  ->  UPDATE a SET ... FROM b WHERE w
+                int comma = -1;
+                for (int i = f + 1; i < set; i++) if (t[i].K == TK.Comma) { comma = i; break; }
+                if (comma < 0) return;
+                var others = t.GetRange(comma + 1, set - comma - 1);
+                var sets = t.GetRange(set, end - set);
+                var tail = t.GetRange(end, t.Count - end);
+                t.RemoveRange(comma, t.Count - comma);
+                t.Add(new Tok(TK.Ws, " "));
+                t.AddRange(sets);
+                t.Add(new Tok(TK.Word, " FROM "));
+                t.AddRange(others);
+                t.Add(new Tok(TK.Ws, " "));
+                t.AddRange(tail);
+                return;
+            }
             int on = FindWord(t, join, "ON");
             int kind = join;
             int p = join - 1;

@@ -5,6 +5,9 @@ Public Class Controllers
     ''' <summary>
     ''' Returns an HRESULT; zero means ppAsmCache now holds the enumerator.
     ''' </summary>
-    Public Declare Auto Function GetEnumerator Lib "Fusion.dll" Alias "CreateAssemblyEnum" (ByRef ppAsmCache As IAssemblyEnum, ByVal pAppCtx As IntPtr, ByVal pName As IntPtr, ByVal dwFlags As CacheFlags, ByVal pvReserved As IntPtr) As Integer
+    Public Shared Function GetEnumerator(ByRef ppAsmCache As IAssemblyEnum, ByVal pAppCtx As IntPtr, ByVal pName As IntPtr, ByVal dwFlags As CacheFlags, ByVal pvReserved As IntPtr) As Integer
+        ' Fusion.dll's CreateAssemblyEnum, through its stand-in (stubs/Fusion).
+        Return FusionStandIn.CreateAssemblyEnum(ppAsmCache, dwFlags)
+    End Function
 End Class
 End Namespace

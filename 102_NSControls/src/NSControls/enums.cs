@@ -14,7 +14,9 @@ namespace NSControls
 	{
 		System = 0,
 		Web = 1,
-		Custom = 2
+		Custom = 2,
+		// The name the forms' designer writes for the custom set.
+		Basic = Custom
 	}
 
 	public enum ColorSortOrder
@@ -24,6 +26,8 @@ namespace NSControls
 		Hue = 2,
 		Saturation = 3,
 		Distance = 4,
-		Unsorted = 5
+		Unsorted = 5,
+		// The name the forms' designer writes for the colors in the order given.
+		ByColor = Unsorted
 	}
 }

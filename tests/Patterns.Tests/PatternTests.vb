@@ -1,0 +1,162 @@
+Imports Xunit
+Imports ZenveLor
+
+''' <summary>
+''' Patterns made as the pattern manager makes them, by CreateObject on their ProgID, and run on
+''' made series whose patterns were worked out by hand.
+''' </summary>
+Public Class PatternTests
+
+    Private Shared Function Bars(ByVal ParamArray afOHLC() As Single) As Single()()
+        Dim aaf(afOHLC.Length \ 4 - 1)() As Single
+        For i As Integer = 0 To aaf.Length - 1
+            aaf(i) = New Single() {afOHLC(4 * i), afOHLC(4 * i + 1), afOHLC(4 * i + 2), afOHLC(4 * i + 3)}
+        Next
+        Return aaf
+    End Function
+
+    ''' <summary>
+    ''' Closes fall a box a bar to 13 (bar 6), then rise; with box 1 and reversal 3 the falling
+    ''' column holds bars 0 to 8 and the rising one starts at bar 9 (close 16.8). Bar 7 engulfs
+    ''' the falling bar 6 in the falling column, and bar 11 engulfs the rising bar 10 in the rising
+    ''' column.
+    ''' </summary>
+    Private Shared Function EngulfingSeries() As CMadeDP
+        Dim oDP As New CMadeDP(Bars(20, 20.5, 18.5, 19, 19, 19.5, 17.5, 18, 18, 18.5, 16.5, 17, 17, 17.5, 15.5, 16,
+                                    16, 16.5, 14.5, 15, 15, 15.5, 13.5, 14, 14.5, 14.8, 12.8, 13, 12.5, 15.2, 12.2, 15,
+                                    15, 16, 14.5, 15.5, 15.5, 17, 15.2, 16.8, 16.8, 17.5, 16.6, 17.4, 17.6, 17.8, 16.3, 16.5))
+        oDP.PointAndFigure = New CMadePnF(12, enuDirection.enuDirectionDown, 0, enuDirection.enuDirectionUp, 9)
+        Return oDP
+    End Function
+
+    <Fact>
+    Public Sub EngulfingCandlesAreFoundAtTheBarsThatEngulf()
+        Dim oPattern As CPatternBase = CreateObject("CyvoVio.CPatternCandleEL")
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(EngulfingSeries(), Nothing, Nothing, 0, 11)
+
+        Assert.Equal(2, atResults.Length)
+        Assert.Equal(New Date(2020, 1, 7), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 8), atResults(0).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuLong, atResults(0).nDirection)
+        Assert.StartsWith("M-EL2-", atResults(0).sPatternKey)
+        Assert.Equal("Engulfing Lines", atResults(0).sDescription)
+        Assert.Equal("Engulfing Lines", atResults(0).sPatternName)
+        Assert.Equal(New Date(2020, 1, 11), atResults(1).dStartDate)
+        Assert.Equal(New Date(2020, 1, 12), atResults(1).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuShort, atResults(1).nDirection)
+        Assert.StartsWith("M-ES2-", atResults(1).sPatternKey)
+    End Sub
+
+    ''' <summary>
+    ''' Bars fall a box a bar (closes 18.8 to 11.8) over bars 0 to 7; bar 8 opens a gap of
+    ''' (14 - 13) / 13 = 7.7% above bar 7 and reverses the column up, and bar 9 rises past bar 8.
+    ''' The gap opens from the eighth box of a falling column: a breakaway gap four boxes past the
+    ''' minimum of 3, coded B, 4, 9 (twice the percentage, capped), seven bars since the reversal.
+    ''' </summary>
+    <Fact>
+    Public Sub GapIsFoundAndClassedByTheColumnItOpensFrom()
+        Dim afOHLC As New List(Of Single)
+        For k As Integer = 0 To 7
+            afOHLC.AddRange(New Single() {19.5F - k, 20 - k, 18.6F - k, 18.8F - k})
+        Next
+        afOHLC.AddRange(New Single() {14.2, 15, 14, 14.8, 14.8, 15.8, 14.5, 15.6, 15.6, 16.4, 15.2, 16.2, 16.2, 17, 15.9, 16.8})
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+        oDP.PointAndFigure = New CMadePnF(12, enuDirection.enuDirectionDown, 0, enuDirection.enuDirectionUp, 8)
+
+        Dim oPattern As CPatternBase = CreateObject("CyvoVio.CPatternGap")
+        oPattern.ParameterValue(5) = 5 ' average gap over 5 bars, so the scan starts at bar 6
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, Nothing, Nothing, 0, 11)
+
+        Assert.Single(atResults)
+        Assert.Equal(New Date(2020, 1, 8), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 10), atResults(0).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuLong, atResults(0).nDirection)
+        Assert.Equal("L-G-B49-7", atResults(0).sPatternKey)
+        Assert.Equal("Breakaway Gap", atResults(0).sDescription)
+    End Sub
+
+    ''' <summary>
+    ''' Bars whose bodies are 0.4 around the given midpoints (falling bars before the lowest
+    ''' midpoint, rising ones from it), then one bar closing at fBreakClose; the true range is 1.
+    ''' </summary>
+    Private Shared Function BandSeries(ByVal afMid() As Single, ByVal fBreakClose As Single) As CMadeDP
+        Dim afOHLC As New List(Of Single)
+        Dim nTurn As Integer = Array.IndexOf(afMid, afMid.Min())
+        For k As Integer = 0 To afMid.Length - 1
+            Dim fHalf As Single = CSng(IIf(k < nTurn, -0.2, 0.2))
+            afOHLC.AddRange(New Single() {afMid(k) - fHalf, afMid(k) + 0.5F, afMid(k) - 0.5F, afMid(k) + fHalf})
+        Next
+        Dim fLast As Single = afMid(afMid.Length - 1)
+        afOHLC.AddRange(New Single() {fLast, Math.Max(fLast, fBreakClose) + 0.1F, Math.Min(fLast, fBreakClose) - 0.1F, fBreakClose})
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+        oDP.AverageTrueRange = 1
+        Return oDP
+    End Function
+
+    ''' <summary>
+    ''' Bars 0 to 4 fall from 20 to 16; bars 5 to 19 alternate between midpoints 10.5 and 10.7
+    ''' (bodies within 10.3 and 10.9), and bar 20 closes at 12. The longest run within 3 ATRs
+    ''' starts at bar 5, so the range runs from bar 5, forms at bar 19 and breaks out upward at
+    ''' bar 20: 15 bars (short term, length code 3), 0.6 ATRs high (height code 1).
+    ''' </summary>
+    <Fact>
+    Public Sub RangeIsFoundFromItsFirstBarToItsBreakout()
+        Dim afMid As New List(Of Single) From {20, 19, 18, 17, 16}
+        For k As Integer = 5 To 19
+            afMid.Add(CSng(IIf(k Mod 2 = 0, 10.5, 10.7)))
+        Next
+        Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternRanges")
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(BandSeries(afMid.ToArray(), 12), Nothing, Nothing, 0, 20)
+
+        Assert.Single(atResults)
+        Assert.Equal(New Date(2020, 1, 6), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 20), atResults(0).dFormDate)
+        Assert.Equal(New Date(2020, 1, 21), atResults(0).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuLong, atResults(0).nDirection)
+        Assert.Equal("S-RNG-3-1", atResults(0).sPatternKey)
+    End Sub
+
+    ''' <summary>
+    ''' Midpoints rise half a point a bar from 10 (bars 0 to 19), so the closes' line rises 9.5
+    ''' over the run while the bodies keep within 0.4 of it; bar 20 closes at 18, below the lower
+    ''' edge (about 19.8 there): a rising channel of 20 bars broken downward.
+    ''' </summary>
+    <Fact>
+    Public Sub RisingChannelIsBrokenDownward()
+        Dim afMid(19) As Single
+        For k As Integer = 0 To 19
+            afMid(k) = 10 + 0.5F * k
+        Next
+        Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternChannels")
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(BandSeries(afMid, 18), Nothing, Nothing, 0, 20)
+
+        Assert.Single(atResults)
+        Assert.Equal(New Date(2020, 1, 1), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 21), atResults(0).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuShort, atResults(0).nDirection)
+        Assert.StartsWith("M-CHR-4-", atResults(0).sPatternKey)
+        Assert.Equal("Rising Channel", atResults(0).sDescription)
+    End Sub
+
+    ''' <summary>
+    ''' Midpoints round down from 20 at bar 0 to 16 at bar 10 and back up to 19.24 at bar 19
+    ''' (16 + 4 ((k - 10) / 10)^2); bar 20 closes at 21, above the lip at bar 0 (body top 20.2):
+    ''' an ascending scallop of 20 bars, 4.4 ATRs deep, broken upward.
+    ''' </summary>
+    <Fact>
+    Public Sub AscendingScallopIsBrokenAboveItsLip()
+        Dim afMid(19) As Single
+        For k As Integer = 0 To 19
+            afMid(k) = 16 + 4 * CSng(((k - 10) / 10) ^ 2)
+        Next
+        Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternScallops")
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(BandSeries(afMid, 21), Nothing, Nothing, 0, 20)
+
+        Assert.Single(atResults)
+        Assert.Equal(New Date(2020, 1, 1), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 21), atResults(0).dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuLong, atResults(0).nDirection)
+        Assert.Equal("M-SCA-4-4", atResults(0).sPatternKey)
+    End Sub
+
+End Class

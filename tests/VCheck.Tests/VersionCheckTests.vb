@@ -1,0 +1,150 @@
+Imports System.IO
+Imports System.Net
+Imports System.Threading
+Imports Microsoft.Win32
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' The version checker's jobs on a program folder made for each test: its Database\vtcln.ini,
+''' a product that the App Paths key names, and the program files to compare.
+''' </summary>
+Public Class VersionCheckTests
+
+    Private ReadOnly msDir As String
+    Private ReadOnly msProduct As String
+
+    Public Sub New()
+        msDir = Path.Combine(Path.GetTempPath(), "vcheck-" & Guid.NewGuid().ToString("N"))
+        msProduct = "Product" & Guid.NewGuid().ToString("N").Substring(0, 8) & ".exe"
+        Directory.CreateDirectory(Path.Combine(msDir, "Database"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Dlls"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Logs"))
+        ' The product and two libraries with the versions their assemblies carry.
+        File.Copy(GetType(VCheck.frmMain).Assembly.Location, Path.Combine(msDir, msProduct))
+        File.Copy(GetType(Uri).Assembly.Location, Path.Combine(msDir, "Dlls", "System.dll"))
+        File.Copy(GetType(System.Xml.XmlDocument).Assembly.Location, Path.Combine(msDir, "Dlls", "System.Xml.dll"))
+        File.WriteAllText(Path.Combine(msDir, "Database", "vtcln.ini"), String.Join(vbCrLf, New String() {
+            "[GENERAL]", "PRODUCT=" & msProduct, "ProductName=VelmeVik", "ProjectINI=Database\VTWeb.INI",
+            "[VTDIR]", msProduct & "=9.9.9.9", "Missing.exe=1.0.0.0",
+            "[VTDIRDlls]", "System.dll=2.0.0.0", "System.Xml.dll=9.0.0.0"}))
+        Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & msProduct)
+            oKey.SetValue("Path", msDir)
+        End Using
+        VelnoMex.modAppUtils.AppPath = msDir
+    End Sub
+
+    Private Function LoadedForm() As VCheck.frmMain
+        Dim oForm As New VCheck.frmMain()
+        oForm.Show()
+        Application.DoEvents()
+        Return oForm
+    End Function
+
+    Private ReadOnly Property LogText() As String
+        Get
+            Return File.ReadAllText(Path.Combine(msDir, "vtclnlog.txt"))
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub StartComparesTheListedVersionsAndListsProcesses()
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            Dim sLog As String = LogText
+            Assert.Contains("Version Check Log for VelmeVik", sLog)
+            Assert.Matches("\*error\*\s+" & msProduct.Replace(".", "\.") & "\s+0\.0\.0\.0\s+9\.9\.9\.9", sLog)
+            Assert.Matches("\*error\*\s+Missing\.exe\s+N/A", sLog)
+            Assert.Matches("newer:\s+System\.dll\s+4\.", sLog)
+            Assert.Matches("\*error\*\s+System\.Xml\.dll\s+4\.", sLog)
+            Assert.Contains("Currently running processes", sLog)
+            Assert.Contains("mono", sLog)
+            Assert.True(oForm.cmdSend.Enabled AndAlso oForm.cmdView.Enabled AndAlso oForm.cmdDupes.Enabled)
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateIniTakesTheVersionsFound()
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            oForm.cmdUpdateINI.PerformClick()
+            Dim sIni As String = File.ReadAllText(Path.Combine(msDir, "Database", "vtcln.ini"))
+            Assert.Contains(msProduct & "=0.0.0.0", sIni)
+            Assert.Contains("Missing.exe=1.0.0.0", sIni)
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateSearchLogsEveryPlaceOfANameFoundTwice()
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            Dim sRoot As String = Path.Combine(msDir, "Search")
+            Directory.CreateDirectory(Path.Combine(sRoot, "a"))
+            Directory.CreateDirectory(Path.Combine(sRoot, "b"))
+            File.WriteAllText(Path.Combine(sRoot, "a", "dao360.dll"), "")
+            File.WriteAllText(Path.Combine(sRoot, "b", "dao360.dll"), "")
+            File.WriteAllText(Path.Combine(sRoot, "b", "msado15.dll"), "")
+
+            VCheck.modFindFiles.FindFiles(New String() {"dao360.dll", "msado15.dll"}, sRoot, oForm)
+
+            Dim sLog As String = LogText
+            Assert.Contains("Duplicate: dao360.dll", sLog)
+            Assert.Contains(Path.Combine(sRoot, "a", "dao360.dll"), sLog)
+            Assert.Contains(Path.Combine(sRoot, "b", "dao360.dll"), sLog)
+            Assert.DoesNotContain("Duplicate: msado15.dll", sLog)
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Send posts the log, with the customer number, to the log server the product INI names.</summary>
+    <Fact>
+    Public Sub SendPostsTheLogToTheLogServer()
+        Dim oListener As New HttpListener()
+        Dim nPort As Integer = 20000 + New Random().Next(20000)
+        oListener.Prefixes.Add("http://localhost:" & nPort & "/")
+        oListener.Start()
+        Dim sBody As String = Nothing
+        Dim sPath As String = Nothing
+        Dim oServer As New Thread(Sub()
+                                      Dim oContext As HttpListenerContext = oListener.GetContext()
+                                      sPath = oContext.Request.Url.AbsolutePath
+                                      sBody = New StreamReader(oContext.Request.InputStream).ReadToEnd()
+                                      oContext.Response.StatusCode = 200
+                                      oContext.Response.Close()
+                                  End Sub)
+        oServer.Start()
+        File.WriteAllText(Path.Combine(msDir, "Database", "VTWeb.INI"), "[WEB]" & vbCrLf & "LogServer=http://localhost:" & nPort & vbCrLf)
+
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            ' The Send dialog is modal: it is filled in and submitted once it shows.
+            Dim oTimer As New System.Windows.Forms.Timer() With {.Interval = 200}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oOpen As Form In Application.OpenForms
+                                            If oOpen.Name = "frmSendLog" Then
+                                                oTimer.Stop()
+                                                Dim oDialog As Object = oOpen
+                                                oDialog.txtCustNum.Text = "12345"
+                                                oDialog.cmdSubmit.PerformClick()
+                                                Exit For
+                                            End If
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            oForm.cmdSend.PerformClick()
+            Assert.True(oServer.Join(20000))
+            Assert.Equal("/bin_Logging/vchecklog.asp", sPath)
+            Dim sLog As String = WebUtility.UrlDecode(sBody)
+            Assert.StartsWith("LogFile=[CustNum:12345]", sLog)
+            Assert.Contains("Version Check Log for VelmeVik", sLog)
+        Finally
+            oForm.Close()
+            oListener.Close()
+        End Try
+    End Sub
+End Class

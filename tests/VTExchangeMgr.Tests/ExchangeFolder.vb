@@ -1,0 +1,74 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+Imports VTExchangeMgr110
+
+' The trade period manager keeps its database and time zones in module globals, as the program
+' has one of it: tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A program folder of its own, holding the exchange database the build ships, and the trade
+''' period manager on it as the program's start makes it (goTradePeriodMgr, defaults US NASDAQ).
+''' </summary>
+Friend Module ExchangeFolder
+    Friend msDir As String
+
+    Friend Function ShippedDatabase() As String
+        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "out", "Database", "ExchangeInfo.otd"))
+    End Function
+
+    Friend Function NewFolder() As String
+        msDir = Path.Combine(Path.GetTempPath(), "exchangemgr-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Database"))
+        File.Copy(ShippedDatabase(), Path.Combine(msDir, "Database", "ExchangeInfo.otd"))
+        VelnoMex.modAppUtils.AppPath = msDir
+        Dim oBusy As New CBusy
+        Call New CBaseLib().InitError(msDir, "ExchangeMgr.log", oBusy, oBusy)
+        goGlobals = New CGlobals
+        Return msDir
+    End Function
+
+    Friend Function NewManager() As CTradePeriodMgr
+        NewFolder()
+        Return OpenManager()
+    End Function
+
+    ''' <summary>A manager on the folder's database, as after a restart.</summary>
+    Friend Function OpenManager() As CTradePeriodMgr
+        If goTradePeriodMgr IsNot Nothing Then goTradePeriodMgr.Terminate()
+        Dim oMgr As New CTradePeriodMgr
+        oMgr.DefaultCountry = "US"
+        oMgr.DefaultExchange = "NASDAQ"
+        oMgr.InitializeADO(msDir & "\Database\ExchangeInfo.otd")
+        goTradePeriodMgr = oMgr
+        Return oMgr
+    End Function
+
+    Friend Function ErrorLog() As String
+        Dim sLog As String = Path.Combine(msDir, "ExchangeMgr.log")
+        Return If(File.Exists(sLog), File.ReadAllText(sLog), "")
+    End Function
+
+    ''' <summary>
+    ''' Runs each step on the window of its name once it shows (dialogs are modal: the test's own
+    ''' call blocks until they close).
+    ''' </summary>
+    Friend Sub WhenShown(ByVal ParamArray aoSteps() As Object)
+        Dim nStep As Integer = 0
+        Dim oTimer As New Timer() With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    If nStep >= aoSteps.Length Then oTimer.Stop() : Exit Sub
+                                    For Each oForm As Form In Application.OpenForms
+                                        If oForm.Visible AndAlso (oForm.Name = CStr(aoSteps(nStep)) OrElse oForm.Text = CStr(aoSteps(nStep))) Then
+                                            Dim oAction As Action(Of Object) = aoSteps(nStep + 1)
+                                            nStep += 2
+                                            oAction(oForm)
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+    End Sub
+End Module
