@@ -84,10 +84,10 @@ Imports ZenveLor.modOTError
 ''' the class and its interface through them. With ClassInterfaceType.None, COM clients see only
 ''' _COTWebLib, so every exported member has to be declared there as well.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("12B0686F-369F-4A65-85C1-90069276C208", "505A675F-418C-446C-8F19-03E1BCBFA001")>
 <System.Runtime.InteropServices.Guid("12B0686F-369F-4A65-85C1-90069276C208")>
 <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)>
 Public Class COTWebLib
+    Implements _COTWebLib
 
 #Region "Export Functions"
 
@@ -193,7 +193,7 @@ Public Class COTWebLib
 #Region "COM interfaces"
 
     ''' <summary>
-    ''' This GUID must match the interface GUID given in the ComClass attribute on the class.
+    ''' This GUID must stay the interface GUID that registered COM clients know.
     ''' </summary>
     <System.Runtime.InteropServices.Guid("505A675F-418C-446C-8F19-03E1BCBFA001"),
      System.Runtime.InteropServices.ComVisible(True)>

@@ -27,6 +27,15 @@ Public Class CWebComm
 
     Const OT_SITE_KEY As String = "YOUR_SITE_KEY"
 
+    'The service's address is a setting: [URLs] OTWebService= in Database\VTWeb.INI
+    Private Const INI_SECTION_URLS As String = "URLs"
+    Private Const INI_ITEM_WEB_SERVICE As String = "OTWebService"
+
+    Public Sub New()
+        moOTWebService = New OTWebService.OTWebService
+        moOTWebService.Url = CIni.LoadStringFromIni(modAppUtils.AppPath & "\Database\VTWeb.INI", INI_SECTION_URLS, INI_ITEM_WEB_SERVICE, moOTWebService.Url)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Const sPROC As String = "CWebComm.Dispose"
         'WARNING: vb has a bug that does not trap ByRef expressions
@@ -437,6 +446,46 @@ Public Class CWebComm
                 SetOrderExecution = False
             End If
 
+        Catch ex As Exception
+            'No reason to halt the app due to network errors
+            modOTError.LogException(ex)
+        End Try
+
+    End Function
+
+    Public Function SavePosition(ByVal nCustNum As Integer, ByVal sBroker As String, ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dEntryDate As Date, ByVal dExitDate As Date, ByVal dEntryPrice As Double, ByVal dExitPrice As Double, ByVal dRealizedPL As Double) As Boolean
+        Const sPROC As String = "SavePosition"
+
+        Try
+            Dim oRes As IAsyncResult
+
+            oRes = moOTWebService.BeginSavePosition(nCustNum, sBroker, sAccountName, sSymbol, sCountry, sExchange, CShort(nSymbolType), dEntryDate, dExitDate, dEntryPrice, dExitPrice, dRealizedPL, OT_SITE_KEY, Nothing, Nothing)
+
+            WaitForResult(oRes, TimeSpan.FromSeconds(TIME_OUT))
+
+            If oRes.IsCompleted Then
+                SavePosition = moOTWebService.EndSavePosition(oRes)
+            End If
+        Catch ex As Exception
+            'No reason to halt the app due to network errors
+            modOTError.LogException(ex)
+        End Try
+
+    End Function
+
+    Public Function SavePositionTransaction(ByVal nCustNum As Integer, ByVal sBroker As String, ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dEntryDate As Date, ByVal dTransDate As Date, ByVal nOrderAction As IOrder.enuOrderAction, ByVal nOrderType As IOrder.enuOrderType, ByVal fQuantity As Single, ByVal dPrice As Double, ByVal dCommission As Double, ByVal dTotalAmount As Double) As Boolean
+        Const sPROC As String = "SavePositionTransaction"
+
+        Try
+            Dim oRes As IAsyncResult
+
+            oRes = moOTWebService.BeginSavePositionTransaction(nCustNum, sBroker, sAccountName, sSymbol, sCountry, sExchange, CShort(nSymbolType), dEntryDate, dTransDate, CShort(nOrderAction), CShort(nOrderType), fQuantity, dPrice, dCommission, dTotalAmount, OT_SITE_KEY, Nothing, Nothing)
+
+            WaitForResult(oRes, TimeSpan.FromSeconds(TIME_OUT))
+
+            If oRes.IsCompleted Then
+                SavePositionTransaction = moOTWebService.EndSavePositionTransaction(oRes)
+            End If
         Catch ex As Exception
             'No reason to halt the app due to network errors
             modOTError.LogException(ex)

@@ -32,6 +32,16 @@ Public MustInherit Class CCalculationsBase
         enuDate
     End Enum
 
+    ''' <summary>
+    ''' The slots of an equity-curve calculation (090 CCalc_EquityCurve, filled by 096 CEquity):
+    ''' the dates, the equity and the percent invested, and the BooleanValue that tells whether the
+    ''' run met its constraints.
+    ''' </summary>
+    Public Const EQUITY As Short = 0
+    Public Const COMPARATIVE As Short = 1
+    Public Const CALCULATION As Short = 2
+    Public Const ISCALCULATED As Short = 1
+
 #End Region
 
 #Region "Public properties and functions"

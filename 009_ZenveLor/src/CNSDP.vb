@@ -809,10 +809,10 @@ Public MustInherit Class CDrawSettingsLineBase
     Public lLineStyle As Integer
 
     ''' <summary>
-    ''' Line width
+    ''' Line width; a new drawing's line is 1 pixel wide.
     ''' </summary>
     ''' <remarks></remarks>
-    Public lLineWidth As Integer
+    Public lLineWidth As Integer = 1
 
     ''' <summary>
     ''' Line color

@@ -351,7 +351,7 @@ Imports System.Collections.Generic
     ''' With bReport the entry gets a timestamp through Log; otherwise the text is written raw.
     ''' Neither path formats the text, so braces in e.ToString are kept as they are.
     ''' </summary>
-    Public Sub LogException(ByVal e As Exception, ByVal bReport As Boolean)
+    Public Sub LogException(ByVal e As Exception, Optional ByVal bReport As Boolean = False)
         If bReport Then
             Log(e.ToString)
         Else

@@ -15,6 +15,9 @@ Imports VelnoMex
 Public Class CMatrix
 	Implements ISerializable
 
+	Public Sub New()
+	End Sub
+
 	''' <summary>
 	''' Keys and types must match GetObjectData. mnTrainFor is stored as Integer.
 	''' </summary>
@@ -2323,8 +2326,8 @@ PickSample:
 		Try
 			Dim bExists As Boolean
 			Dim dtCurrent As DataTable
-			Dim oCmd As System.Data.OleDb.OleDbCommand
-			Dim oConnDAO As System.Data.OleDb.OleDbConnection
+			Dim oCmd As OleDb.OleDbCommand
+			Dim oConnDAO As OleDb.OleDbConnection
 			Dim oConn As VelnoMex.CADOConnection
 			Dim lColumns As Integer
 			Dim lValues As Integer
@@ -2346,12 +2349,12 @@ PickSample:
 			If Not bExists Then
 				Return 0
 			End If
-			oConnDAO = New System.Data.OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
+			oConnDAO = New OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
 
 			sSQL = "SELECT COUNT (*) FROM [" & sTable & "]" & AddWhereStatement(sSymbol)
 
 			oConnDAO.Open()
-			oCmd = New System.Data.OleDb.OleDbCommand(sSQL, oConnDAO)
+			oCmd = New OleDb.OleDbCommand(sSQL, oConnDAO)
 			lRecord = CInt(oCmd.ExecuteScalar)
 			oCmd.Dispose()
 			oCmd = Nothing

@@ -490,7 +490,7 @@ Public Class ctlMatrixSettings
             If mdelAddParam Is Nothing Then Exit Sub
             ' Both symbol-scope buttons register the same classification parameter. Each mouse-up
             ' calls the delegate again.
-            mdelAddParam(New String() {Nothing, Nothing, "Symbol Matrix"}, enuFieldType.enuClassification, True, -1, 0, 1)
+            mdelAddParam(New String() {Nothing, Nothing, "Symbol Matrix"}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             Dim sMSG2 As String = ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & sMsg
             modOTError.LogError(ex, Err.Number, Err.Description, sMSG2, True)
@@ -500,7 +500,7 @@ Public Class ctlMatrixSettings
         Dim sMsg As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Number of Bars"}, enuFieldType.enuOptions, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Number of Bars"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             Dim sMSG2 As String = ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & sMsg
             modOTError.LogError(ex, Err.Number, Err.Description, sMSG2, True)
@@ -511,7 +511,7 @@ Public Class ctlMatrixSettings
         Dim sMsg As String = String.Empty
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Iterations"}, enuFieldType.enuOptions, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Iterations"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             Dim sMSG2 As String = ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & sMsg
             modOTError.LogError(ex, Err.Number, Err.Description, sMSG2, True)
@@ -526,7 +526,7 @@ Public Class ctlMatrixSettings
         Try
             If mdelAddParam Is Nothing Then Exit Sub
             Dim s As String = "Order"
-            mdelAddParam(New String() {Nothing, Nothing, s}, enuFieldType.enuOptions, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, s}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             Dim sMSG2 As String = ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & sMsg
             modOTError.LogError(ex, Err.Number, Err.Description, sMSG2, True)
@@ -541,7 +541,7 @@ Public Class ctlMatrixSettings
         Try
             If mdelAddParam Is Nothing Then Exit Sub
             Dim s As String = "Max Samples"
-            mdelAddParam(New String() {Nothing, Nothing, s}, enuFieldType.enuOptions, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, s}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             Dim sMSG2 As String = ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & sMsg
             modOTError.LogError(ex, Err.Number, Err.Description, sMSG2, True)

@@ -12,13 +12,13 @@ Public Class frmMatrixRun
 
     Private WithEvents moMatrix As CMatrix
 
-    Dim WithEvents ctlFitnessCurve1 As VelnoMex.ctlCurvePlot
+    Dim WithEvents ctlFitnessCurve1 As New VelnoMex.ctlCurvePlot
     Dim mbQuit As Boolean
     Dim mnLastIter As Integer
     Dim mafCertaintyLong() As Single
     Dim mafCertaintyShort() As Single
     Dim mbLong As Boolean
-    Dim WithEvents ctlMatrixSettings1 As ctlMatrixSettings
+    Dim WithEvents ctlMatrixSettings1 As New ctlMatrixSettings
 
     Protected Overrides Sub InitializeNSComponents()
         ctlFitnessCurve1.SetControlSize(lblctlFitnessCurve1)
@@ -164,7 +164,7 @@ Public Class frmMatrixRun
         End Try
     End Sub
 
-    Private Sub frmMatrixRun_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
+    Private Sub frmMatrixRun_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Const sPROCEDURE As String = "frmMatrixRun_FormClosed"
         Dim sNativeError As String = String.Empty
 

@@ -685,4 +685,11 @@ Public Class CDrawAlert
     End Function
 
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsAlert()
+        ' InitTexture loads the alert texture while the handle is -1.
+        mlAlertTexture = -1
+    End Sub
+
 End Class

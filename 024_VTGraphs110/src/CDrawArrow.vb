@@ -843,4 +843,9 @@ Imports VelnoMex.modGraphUtils
 
     End Sub
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsArrow()
+    End Sub
+
 End Class

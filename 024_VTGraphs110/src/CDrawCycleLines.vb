@@ -852,4 +852,9 @@ Public Class CDrawCycleLines
 
     End Sub
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsCycleLines()
+    End Sub
+
 End Class

@@ -1180,4 +1180,12 @@ Public Class CDrawEights
         FormatPrice = Format(fPrice, sFormat)
     End Function
 #End Region
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsEights()
+        ' InitTexture loads the alert texture while the handle is -1.
+        mlAlertTexture = -1
+    End Sub
+
 End Class

@@ -859,4 +859,10 @@ Public Class CDrawEllipse
         End Set
 
     End Property
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsEllipse()
+    End Sub
+
 End Class

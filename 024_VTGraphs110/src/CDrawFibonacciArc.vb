@@ -766,4 +766,12 @@ Imports VelnoMex.modGraphUtils
 	End Function
 
 
+	Public Sub New()
+		MyBase.New()
+		moSettings = New CDrawsettingsFibonacciArc()
+		' The Fibonacci arcs, as parts of the distance from point 1 to point 2.
+		mafRatios = New Single() {0.382!, 0.5!, 0.618!}
+		ReDim mafDevArcs(mafRatios.Length - 1, 3)
+	End Sub
+
 End Class

@@ -871,4 +871,13 @@ Imports VelnoMex
     End Function 'FormatPrice
 
 #End Region 'Private Methods
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsFibonacciExt()
+        ' The Fibonacci extensions, as parts of the move from point 1 to point 2.
+        mafRatios = New Single() {0.618!, 1.0!, 1.618!}
+        ReDim mafY(mafRatios.Length - 1)
+    End Sub
+
 End Class 'CDrawFibonacciExt

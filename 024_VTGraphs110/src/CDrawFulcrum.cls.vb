@@ -1324,4 +1324,9 @@ Public Class CDrawFulcrum
 		Return System.Math.Round(CLng(dLevel / dTickSize) * dTickSize, nDecPlaces)
 	End Function
 	
+	Public Sub New()
+		MyBase.New()
+		moSettings = New CDrawSettingsFulcrum()
+	End Sub
+
 End Class

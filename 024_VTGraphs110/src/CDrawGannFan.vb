@@ -964,4 +964,13 @@ Option Explicit On
 
         moPCD.DrawScale = lDrawScale
     End Sub
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsGannFan()
+        ' The Gann angles 1x8 to 8x1; the 1x1 line is index 4.
+        mafSlopes = New Single() {0.125!, 0.25!, 1 / 3.0!, 0.5!, 1.0!, 2.0!, 3.0!, 4.0!, 8.0!}
+        ReDim mafY(mafSlopes.Length - 1)
+    End Sub
+
 End Class

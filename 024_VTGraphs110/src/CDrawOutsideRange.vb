@@ -929,4 +929,9 @@ Public Class CDrawOutsideRange
     End With
   End Sub
 
+  Public Sub New()
+      MyBase.New()
+      moSettings = New CDrawSettingsOutsideRange()
+  End Sub
+
 End Class

@@ -767,4 +767,9 @@ Imports VelnoMex.modGraphUtils
         enuSelectAll = 4
     End Enum
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsParallelLines()
+    End Sub
+
 End Class

@@ -967,4 +967,10 @@ Public Class CDrawPitchfork
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
 		End Try
 	End Function
+
+	Public Sub New()
+		MyBase.New()
+		moSettings = New CDrawSettingsPitchfork()
+	End Sub
+
 End Class

@@ -780,4 +780,10 @@ Imports VelnoMex.modGraphUtils
             moSettings.InRange = value
         End Set
     End Property
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsRectangle()
+    End Sub
+
 End Class

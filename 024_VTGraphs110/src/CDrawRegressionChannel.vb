@@ -1070,4 +1070,9 @@ Public Class CDrawRegressionChannel
 
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsRegressionChannel()
+    End Sub
+
 End Class

@@ -955,4 +955,9 @@ setall:
         FormatPrice = Format$(fPrice, fDecPlaces)
     End Function
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsRewardRisk()
+    End Sub
+
 End Class

@@ -22,6 +22,15 @@ Public Class CDrawSettingsEllipse
     Friend bShowAcrossTimeframes As Boolean 'Persistent
     '==================================================================
 
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeEllipse
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+    End Sub
+
 
     ' ===============================================================
     ' Purpose: Reads the object's data from a binary stream.

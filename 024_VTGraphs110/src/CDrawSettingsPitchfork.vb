@@ -31,6 +31,16 @@ Public Class CDrawSettingsPitchfork
     Friend nWidth As Short
     Friend bShowAcrossTimeframes As Boolean
 
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypePitchfork
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+        nWidth = 1
+    End Sub
+
 #End Region
 
 #Region "Methods"

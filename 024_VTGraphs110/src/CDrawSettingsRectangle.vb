@@ -24,6 +24,15 @@ Public Class CDrawSettingsRectangle
     Friend bShowAcrossTimeframes As Boolean
 #End Region
 
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeRectangle
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+    End Sub
+
 #Region "Methods"
     ''' <summary>
     ''' Must mirror ToBinary field for field: 14 fixed bytes plus the length-prefixed sTPExchange.

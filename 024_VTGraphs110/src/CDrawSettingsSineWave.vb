@@ -27,6 +27,18 @@ Public Class CDrawSettingsSineWave
     Friend nWidth As Short
     Friend bShowAcrossTimeframes As Boolean
 #End Region
+
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeSineWave
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+        ' A new wave runs one cycle between its points, as high as they are apart.
+        fAmplitude = 1
+        fFrequency = 1
+    End Sub
 #Region "Methods"
     ''' <summary>
     ''' The fixed fields total 32 bytes (1+1+4+4+2+4+4+4+4+2+2), plus the length-prefixed

@@ -21,6 +21,15 @@ Public Class CDrawSettingsTarget
     Friend sTPExchange As String
     Friend bShowAcrossTimeframes As Boolean
 #End Region
+
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeTarget
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+    End Sub
 #Region "Methods"
     ''' <summary>
     ''' Same layout as ToBinary: 14 fixed bytes plus the length-prefixed sTPExchange. The order must

@@ -838,4 +838,10 @@ Public Class CDrawSignal
     End Function
 
 #End Region
+
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsSignal()
+    End Sub
+
 End Class

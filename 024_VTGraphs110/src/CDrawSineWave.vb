@@ -684,4 +684,9 @@ Public Class CDrawSineWave
     End Function
 
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsSineWave()
+    End Sub
+
 End Class

@@ -611,4 +611,9 @@ Imports ZenveLor.enuGraphType
     End Function
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsTarget()
+    End Sub
+
 End Class

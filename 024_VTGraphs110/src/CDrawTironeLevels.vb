@@ -749,4 +749,9 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 	End Sub
 #End Region
 
+	Public Sub New()
+		MyBase.New()
+		moSettings = New CDrawSettingsTironeLevels()
+	End Sub
+
 End Class

@@ -991,4 +991,11 @@ Public Class CDrawTrendline
 
 #End Region
 
+    Public Sub New()
+        MyBase.New()
+        moSettings = New CDrawSettingsTrendline()
+        ' InitTexture loads the alert texture while the handle is -1.
+        mlAlertTexture = -1
+    End Sub
+
 End Class

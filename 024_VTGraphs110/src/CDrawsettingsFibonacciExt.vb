@@ -28,6 +28,16 @@ Public Class CDrawSettingsFibonacciExt
     Friend bShowAcrossTimeframes As Boolean 'Persistent
     '==================================================================
 
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeFibonacciExt
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+        lLineWidth = 1
+    End Sub
+
 
     ' ===============================================================
     ' Purpose: Reads the object's data from a binary stream.

@@ -19,6 +19,15 @@ Public Class CDrawSettingsGannFan
     Friend bShowAcrossTimeframes As Boolean 'Persistent
     '==================================================================
 
+    Public Sub New()
+        mnGraphType = enuGraphType.enuGraphTypeGannFan
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+        ' Empty rather than Nothing, because BinaryWriter.Write rejects a null string.
+        sTPExchange = ""
+        bShowAcrossTimeframes = True
+    End Sub
+
 
     ' ===============================================================
     ' Purpose: Reads the object's data from a binary stream.

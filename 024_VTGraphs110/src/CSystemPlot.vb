@@ -2383,4 +2383,9 @@ Imports ZenveLor
     End Sub
 
 
+    Public Sub New()
+        MyBase.New()
+        mcolGraphs = New Collection()
+    End Sub
+
 End Class

@@ -196,13 +196,13 @@ Partial Public Class CNeuralNetwork
                     ' the output weights move.
                     Select Case mnTransferFunction
                         ' CSng rounds the delta to single precision in the tanh case only.
-                        Case enuTransferFunction.PlainVanilla
+                        Case enuTransferFunction.enuHyperbolicTangent
                             'derivative of tanh is (1-(tanh(x))^2) = 1-(y^2)
                             'but, we have already used y=tanh(x), therefore
                             'dy/dx = 1-(y^2)
                             afDelta_ho(i) = CSng((1 - mafNet2(i) ^ 2) * (mafWho(i) * fError))
 
-                        Case enuTransferFunction.Sigmoid
+                        Case enuTransferFunction.enuSigmoid
                             'derivative of sigmoid is (sigmoid(x)*(1-sigmoid(x)))
                             'but, we have already used y=sigmoid(x), therefore
                             'dy/dx = y*(1-y)
@@ -215,13 +215,13 @@ Partial Public Class CNeuralNetwork
 
                     For j = 0 To mnNumHiddenNeuronsTwo - 1
                         Select Case mnTransferFunction
-                            Case enuTransferFunction.PlainVanilla
+                            Case enuTransferFunction.enuHyperbolicTangent
                                 'derivative of tanh is (1-(tanh(x))^2) = 1-(y^2)
                                 'but, we have already used y=tanh(x), therefore
                                 'dy/dx = 1-(y^2)
                                 afDelta_ih(i) = CSng(afDelta_ih(i) + ((1 - mafNet(i) ^ 2) * (mafWhh(i, j) * afDelta_ho(j))))
 
-                            Case enuTransferFunction.Sigmoid
+                            Case enuTransferFunction.enuSigmoid
                                 'derivative of sigmoid is (sigmoid(x)*(1-sigmoid(x)))
                                 'but, we have already used y=sigmoid(x), therefore
                                 'dy/dx = y*(1-y)
@@ -266,12 +266,12 @@ Partial Public Class CNeuralNetwork
                 'delta_ih(i)
                 For i = 0 To mnNumHiddenNeurons - 1
                     Select Case mnTransferFunction
-                        Case enuTransferFunction.PlainVanilla
+                        Case enuTransferFunction.enuHyperbolicTangent
                             'derivative of tanh is (1-(tanh(x))^2) = 1-(y^2)
                             'but, we have already used y=tanh(x), therefore
                             'dy/dx = 1-(y^2)
                             afDelta_ih(i) = CSng((1 - mafNet(i) ^ 2) * (mafWho(i) * fError))
-                        Case enuTransferFunction.Sigmoid
+                        Case enuTransferFunction.enuSigmoid
                             'derivative of sigmoid is (sigmoid(x)*(1-sigmoid(x)))
                             'but, we have already used y=sigmoid(x), therefore
                             'dy/dx = y*(1-y)

@@ -25,8 +25,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Public Class CNeuralNetwork
     Implements System.Runtime.Serialization.ISerializable
 
-    Public Event MessageEvent As MessageEventHandler
-
     '******************************
     '* Neural Net Solver Members
 
@@ -115,9 +113,9 @@ Partial Public Class CNeuralNetwork
                             ' The stored activation y is used rather than the net input: the
                             ' symmetric function's derivative is 1 - y^2 and the sigmoid's is
                             ' y(1 - y).
-                            Case enuTransferFunction.SIGMOIDSYM
+                            Case enuTransferFunction.enuHyperbolicTangent
                                 adWhoAvgGrad2(nSamp) = CSng((1 - mafNet2(nSamp) ^ 2) * (mafWho(nSamp) * nDiff))
-                            Case enuTransferFunction.SIGMOID
+                            Case enuTransferFunction.enuSigmoid
                                 adWhoAvgGrad2(nSamp) = mafNet2(nSamp) * (1 - mafNet2(nSamp)) * (mafWho(nSamp) * nDiff)
                         End Select
                     Next nSamp
@@ -129,9 +127,9 @@ Partial Public Class CNeuralNetwork
                         adWhoAvgGrad1(nSamp) = 0
                         For nNeuInp = 0 To mnNumHiddenNeuronsTwo - 1
                             Select Case mnTransferFunction
-                                Case enuTransferFunction.SIGMOIDSYM
+                                Case enuTransferFunction.enuHyperbolicTangent
                                     adWhoAvgGrad1(nSamp) = CSng(adWhoAvgGrad1(nSamp) + (1 - mafNet(nSamp) ^ 2) * (mafWhh(nSamp, nNeuInp) * adWhoAvgGrad2(nNeuInp)))
-                                Case enuTransferFunction.SIGMOID
+                                Case enuTransferFunction.enuSigmoid
                                     adWhoAvgGrad1(nSamp) += mafNet(nSamp) * (1 - mafNet(nSamp)) * (mafWhh(nSamp, nNeuInp) * adWhoAvgGrad2(nNeuInp))
                             End Select
                         Next
@@ -167,9 +165,9 @@ Partial Public Class CNeuralNetwork
                     'Start calc of adagrad delta_W_H:
                     For nSamp = 0 To mnNumHiddenNeurons - 1
                         Select Case mnTransferFunction
-                            Case enuTransferFunction.SIGMOIDSYM
+                            Case enuTransferFunction.enuHyperbolicTangent
                                 adWhoAvgGrad1(nSamp) = CSng((1 - mafNet(nSamp) ^ 2) * mafWho(nSamp) * nDiff)
-                            Case enuTransferFunction.SIGMOID
+                            Case enuTransferFunction.enuSigmoid
                                 adWhoAvgGrad1(nSamp) = mafNet(nSamp) * (1 - mafNet(nSamp)) * mafWho(nSamp) * nDiff
                         End Select
                     Next
@@ -340,11 +338,11 @@ Partial Public Class CNeuralNetwork
         dValue = System.Math.Max(dValue, -100)
 
         Select Case mnTransferFunction
-            Case enuTransferFunction.SIGMOIDSYM
+            Case enuTransferFunction.enuHyperbolicTangent
                 ' This equals tanh, with a range of -1 to 1. A transfer function value not
                 ' listed here returns 0.
                 Activation = (System.Math.Exp(dValue) - System.Math.Exp(-dValue)) / (System.Math.Exp(dValue) + System.Math.Exp(-dValue))
-            Case enuTransferFunction.SIGMOID
+            Case enuTransferFunction.enuSigmoid
                 Activation = 1 / (1 + System.Math.Exp(dValue * -1))
         End Select
     End Function
@@ -361,9 +359,9 @@ Partial Public Class CNeuralNetwork
 
             If mabPerf(nInp) Then
                 Select Case mnRescaleMethod
-                    Case enuRescaleMethod.NONE
+                    Case enuRescaleMethod.enuNone
                         Rescale = fValue
-                    Case enuRescaleMethod.MIN_MAX
+                    Case enuRescaleMethod.enuLinear
                         ' The bounds are the grid columns mnSamplesOutOfRange and GRID_POINTS
                         ' - mnSamplesOutOfRange. For example, with bounds 10 and 30, a value
                         ' of 20 maps to 0.5, 10 maps to 0 and 30 maps to 1.
@@ -375,7 +373,7 @@ Partial Public Class CNeuralNetwork
                         Else
                             Rescale = ((fValue - dMax) / (dMin - dMax))
                         End If
-                    Case enuRescaleMethod.Z_SCORE
+                    Case enuRescaleMethod.enuZScore
                         If matVariableStats(nInp).dStandardDeviation = 0# Then
                             Rescale = fValue
                         Else
@@ -405,9 +403,9 @@ Partial Public Class CNeuralNetwork
 
             If mabPerf(nInp) Then
                 Select Case mnRescaleMethod
-                    Case enuRescaleMethod.NONE
+                    Case enuRescaleMethod.enuNone
                         InvRescale = fValue
-                    Case enuRescaleMethod.MIN_MAX
+                    Case enuRescaleMethod.enuLinear
                         Dim dMax As Double = mafGrid(nInp, mnSamplesOutOfRange)
                         Dim dMin As Double = mafGrid(nInp, (GRID_POINTS - mnSamplesOutOfRange))
                         If dMin = dMax Then
@@ -416,7 +414,7 @@ Partial Public Class CNeuralNetwork
                             ' With bounds 10 and 30, a value of 0.5 returns to 20.
                             InvRescale = (dMax + ((dMin - dMax) * fValue))
                         End If
-                    Case enuRescaleMethod.Z_SCORE
+                    Case enuRescaleMethod.enuZScore
                         If matVariableStats(nInp).dStandardDeviation = 0# Then
                             InvRescale = fValue
                         Else
@@ -624,11 +622,11 @@ Partial Public Class CNeuralNetwork
                     Loop
 
                     ' Update progress for caller:
-                    If nCurRow Mod 250 = 0 Then RaiseEvent MessageEvent("", TL("%1%", Format(nCurRow / nNumSamples * 100, "#.00")))
+                    If nCurRow Mod 250 = 0 Then RaiseEvent Message("", TL("%1%", Format(nCurRow / nNumSamples * 100, "#.00")))
                 Next
 
                 ' GRID_POINTS is 100, so this reports completion as 100.00.
-                RaiseEvent MessageEvent("", TL("%1%", Format(GRID_POINTS, "#.00")))
+                RaiseEvent Message("", TL("%1%", Format(GRID_POINTS, "#.00")))
 
                 ' Indicate training set size:
                 oDst.Close()

@@ -133,7 +133,7 @@ Partial Public Class CNeuralNetwork
 					' Types other than enuChar and enuNumeric get equal-count bins built from
 					' database rows. Those two types take the category branch, where a value
 					' equals its bin index.
-					mabPerf(nVariable) = anInputTypes(nVariable) <> enuDataTypeCode.enuChar And anInputTypes(nVariable) <> enuDataTypeCode.enuNumeric
+					mabPerf(nVariable) = anInputTypes(nVariable) <> VelnoMex.modAITypes.enuAIMeasurementType.enuBinary And anInputTypes(nVariable) <> VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
 					If mabPerf(nVariable) Then
 
 						nNumSortedData = GetSortedData(sUniqueID, afSortedTarget, afData, bLong, sSymbol, dStartDate, dEndDate, nIndividual, nVariable + 1)
@@ -517,7 +517,7 @@ Partial Public Class CNeuralNetwork
 
           Next x
 
-          mabPerf(nVariable) = anInputTypes(nVariable) <> enuDataTypeCode.enuChar And anInputTypes(nVariable) <> enuDataTypeCode.enuNumeric
+          mabPerf(nVariable) = anInputTypes(nVariable) <> VelnoMex.modAITypes.enuAIMeasurementType.enuBinary And anInputTypes(nVariable) <> VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
 
         Next nVariable
 

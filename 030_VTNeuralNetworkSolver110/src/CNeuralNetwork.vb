@@ -138,6 +138,9 @@ Imports VelnoMex.clsRegression
 
 #Region "Constructor/Destructor"
 
+    Public Sub New()
+    End Sub
+
     ' This constructor is used to deserialize values. 
     Protected Sub New(ByVal oData As SerializationInfo, _
       ByVal oContext As StreamingContext)

@@ -146,7 +146,7 @@ Partial Public Class ctlNNSettings
             Else
                 ' Both option buttons of the pair register the same single parameter, so either
                 ' click gives one "Symbol Network" entry.
-                mdelAddParam(New String() {Nothing, Nothing, "Symbol Network"}, enuFieldType.giFT_String, True, -1, 0, 1)
+                mdelAddParam(New String() {Nothing, Nothing, "Symbol Network"}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
             End If
 
             Exit Sub
@@ -165,7 +165,7 @@ Partial Public Class ctlNNSettings
             If mdelAddParam Is Nothing Then
 
             Else
-                mdelAddParam(New String() {Nothing, Nothing, "Dynamic Network"}, enuFieldType.giFT_String, True, -1, 0, 1)
+                mdelAddParam(New String() {Nothing, Nothing, "Dynamic Network"}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
             End If
 
             Exit Sub
@@ -186,7 +186,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Dynamic Step"}, enuFieldType.giFT_Integer, False, 0, 4, 1)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Dynamic Step"}, enuFieldType.enuFieldTypeLong, False, 0, 4, 1)
             End If
 
             Exit Sub
@@ -204,7 +204,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Cluster Network"}, enuFieldType.giFT_String, True, -1, 0, 1)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Cluster Network"}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
             End If
 
             Exit Sub
@@ -222,7 +222,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Number of Individuals"}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Number of Individuals"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
             Exit Sub
@@ -240,7 +240,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Number of Bars"}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Number of Bars"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
             Exit Sub
@@ -258,7 +258,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Samples Out of Range"}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Samples Out of Range"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
             Exit Sub
@@ -276,7 +276,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Iterations"}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Iterations"}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
             Exit Sub
@@ -298,7 +298,7 @@ Partial Public Class ctlNNSettings
 
             If mdelAddParam Is Nothing Then
 
-            Else: mdelAddParam(New String() {Nothing, Nothing, "Precision"}, enuFieldType.giFT_Integer, False, 0, 2, 1)
+            Else: mdelAddParam(New String() {Nothing, Nothing, "Precision"}, enuFieldType.enuFieldTypeLong, False, 0, 2, 1)
             End If
 
             Exit Sub
@@ -328,7 +328,7 @@ Partial Public Class ctlNNSettings
                 sText = "Short"
             End If
             sText = sText & " Transfer Function"
-            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.giFT_String, True, -1, 0, 1)
+            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
 
             Exit Sub
 
@@ -352,7 +352,7 @@ Partial Public Class ctlNNSettings
                 sText = "Short"
             End If
             sText = sText & " Hidden Neurons"
-            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
             Exit Sub
 
@@ -376,7 +376,7 @@ Partial Public Class ctlNNSettings
                 sText = "Short"
             End If
             sText = sText & " Max Samples"
-            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
             Exit Sub
 
@@ -400,7 +400,7 @@ Partial Public Class ctlNNSettings
                 sText = "Short"
             End If
             sText = sText & " Hidden Neurons EL"
-            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.giFT_Integer, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
             Exit Sub
 
@@ -428,7 +428,7 @@ Partial Public Class ctlNNSettings
                 sText = "Short"
             End If
             sText = sText & " Extra Layer"
-            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.giFT_String, True, -1, 0, 1)
+            mdelAddParam(New String() {Nothing, Nothing, sText}, enuFieldType.enuFieldTypeString, True, -1, 0, 1)
 
             Exit Sub
 

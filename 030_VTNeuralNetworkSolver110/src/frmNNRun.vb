@@ -8,7 +8,7 @@ Public Class frmNNRun
     Inherits ZenveLor.frmBase
 
     Private WithEvents moNeuralNet As CNeuralNetwork
-    Private WithEvents ctlFitnessCurve1 As VelnoMex.ctlCurvePlot
+    Private WithEvents ctlFitnessCurve1 As New VelnoMex.ctlCurvePlot
     Private mbQuit As Boolean
     Private mnLastIter As Integer
     Private mafCertaintyLong() As Single
@@ -17,7 +17,7 @@ Public Class frmNNRun
     Private mafCertaintyValShort() As Single
     Private mbLong As Boolean
     Private mnNumLongs As Integer
-    Private WithEvents ctlNNSettings1 As ctlNNSettings
+    Private WithEvents ctlNNSettings1 As New ctlNNSettings
     Private mnNumShorts As Integer
 
     Protected Overrides Sub InitializeNSComponents()

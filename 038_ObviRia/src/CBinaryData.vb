@@ -25,7 +25,7 @@ Public Class CBinaryData
     Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Single, ByRef src As Integer, ByVal nLength As Integer) As Boolean
     Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Double, ByRef src As Int64, ByVal nLength As Integer) As Boolean
 
-    Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByVal dst As Integer, ByVal src As Integer, ByVal nLength As Integer) As Boolean
+    Public Declare Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByVal dst As IntPtr, ByVal src As IntPtr, ByVal nLength As Integer) As Boolean
 
     Dim mDataByte As SortedList
     Dim mDataShort As SortedList
@@ -67,6 +67,19 @@ Public Class CBinaryData
         enuDataTypeDoubleArray = 4096 'mask
         enuDataTypeDateArray = 8192 'mask
         enuDataTypeStringArray = 16384 'mask
+        enuDataTypeBitArray = &H8000S 'mask
+    End Enum
+
+    ''' <summary>
+    ''' Packet types of the connection layer (MelvaVik.CConnection): heartbeat, error note and file
+    ''' transfer. They sit below 13, where the services' own packet types begin (enuScanData).
+    ''' </summary>
+    Public Enum enuDataTypes As Byte
+        NSError = 1         '1: error code (byte), 2: description
+        TimeUpdate = 9      '1: server time (UTC)
+        SendFile = 10       '1: file name, 2: length, 3: zipped
+        SendFileData = 11   '1: packet number, 2: length, 3: offset, 4: bytes
+        EndFileSend = 12    '1: file name, 2: packet count
     End Enum
 
 
@@ -161,6 +174,7 @@ Public Class CBinaryData
         WriteDataDoubleArray(mDataDateArray, pData, abyData, nBufOffset)
         WriteDataStringArray(mDataStringArray, pData, abyData, nBufOffset)
         WriteDataByteArrayLong(mDataByteArrayLong, pData, abyData, nBufOffset)
+        WriteDataBitArray(mDataBitArray, pData, abyData, nBufOffset)
 
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pData)
 
@@ -234,6 +248,7 @@ Public Class CBinaryData
         If (mnDataTypeMask And enuDataType.enuDataTypeDateArray) Then mDataDateArray = ReadDataDoubleArray(pData, abyData, nBufOffset)
         If (mnDataTypeMask And enuDataType.enuDataTypeStringArray) Then mDataStringArray = ReadDataStringArray(pData, abyData, nBufOffset)
         If (mnDataTypeMask And enuDataType.enuDataTypeByteArrayLong) Then mDataByteArrayLong = ReadDataByteArrayLong(pData, abyData, nBufOffset)
+        If (mnDataTypeMask And enuDataType.enuDataTypeBitArray) Then mDataBitArray = ReadDataBitArray(pData, abyData, nBufOffset)
 
         System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pData)
 
@@ -462,6 +477,20 @@ Public Class CBinaryData
 
         mnLength += (asData.Length * LEN_BYTE + 2) + 1 'id plus word for length
         mnDataTypeMask = mnDataTypeMask Or enuDataType.enuDataTypeStringArray
+
+    End Sub
+
+    Public Sub SetBitArray(ByVal nId As Byte, ByRef abData() As Boolean)
+
+        If mDataBitArray Is Nothing Then
+            mDataBitArray = New SortedList(1)
+            mnLength += 1 'Number of elements
+        End If
+
+        mDataBitArray.Add(nId, New BitArray(abData))
+
+        mnLength += (((abData.Length + 7) \ 8) * LEN_BYTE + 2) + 1 'id plus word for the number of bits
+        mnDataTypeMask = mnDataTypeMask Or enuDataType.enuDataTypeBitArray
 
     End Sub
 
@@ -886,7 +915,7 @@ Public Class CBinaryData
             CheckRange(abyData, nOffset, CLng(nLen) * LEN_SHORT)
             ReDim anData(nLen - 1)
             pTempData = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_SHORT)
-            MoveMemory(pTempData.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_SHORT)
+            MoveMemory(pTempData, pData + nOffset, nLen * LEN_SHORT)
             System.Runtime.InteropServices.Marshal.Copy(pTempData, anData, 0, nLen)
 
             nOffset += nLen * LEN_SHORT
@@ -920,7 +949,7 @@ Public Class CBinaryData
             CheckRange(abyData, nOffset, CLng(nLen) * LEN_INT)
             ReDim anData(nLen - 1)
             pTempData = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_INT)
-            MoveMemory(pTempData.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_INT)
+            MoveMemory(pTempData, pData + nOffset, nLen * LEN_INT)
             System.Runtime.InteropServices.Marshal.Copy(pTempData, anData, 0, nLen)
 
             nOffset += nLen * LEN_INT
@@ -955,7 +984,7 @@ Public Class CBinaryData
             ReDim afData(nLen - 1)
             pTempData = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_SINGLE)
 
-            MoveMemory(pTempData.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_SINGLE)
+            MoveMemory(pTempData, pData + nOffset, nLen * LEN_SINGLE)
             System.Runtime.InteropServices.Marshal.Copy(pTempData, afData, 0, nLen)
 
             nOffset += nLen * LEN_SINGLE
@@ -989,7 +1018,7 @@ Public Class CBinaryData
             CheckRange(abyData, nOffset, CLng(nLen) * LEN_DOUBLE)
             ReDim afData(nLen - 1)
             pTempData = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(nLen * LEN_DOUBLE)
-            MoveMemory(pTempData.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_DOUBLE)
+            MoveMemory(pTempData, pData + nOffset, nLen * LEN_DOUBLE)
             System.Runtime.InteropServices.Marshal.Copy(pTempData, afData, 0, nLen)
 
             nOffset += nLen * LEN_DOUBLE
@@ -1381,6 +1410,33 @@ Public Class CBinaryData
                 nOffset += asData(k).Length
             Next k
 
+        Next i
+
+    End Sub
+
+    Private Sub WriteDataBitArray(ByVal oData As SortedList, ByVal pData As IntPtr, ByRef abyData() As Byte, ByRef nOffset As Integer)
+
+        Dim bitData As BitArray
+        Dim byData() As Byte
+        Dim i As Integer
+
+        If oData Is Nothing Then Exit Sub
+        If oData.Count = 0 Then Exit Sub
+
+        abyData(nOffset) = CByte(oData.Count)
+        nOffset += 1
+
+        For i = 0 To oData.Count - 1
+            abyData(nOffset) = CByte(oData.GetKey(i))
+            nOffset += 1
+            bitData = CType(oData.GetByIndex(i), BitArray)
+            Marshal.WriteInt16(pData, 0, CShort(bitData.Length)) 'write the number of bits
+            Marshal.Copy(pData, abyData, nOffset, 2)
+            nOffset += 2
+            ReDim byData((bitData.Length + 7) \ 8 - 1)
+            bitData.CopyTo(byData, 0) 'first bit in the low bit of the first byte, as ReadDataBitArray reads it
+            Array.Copy(byData, 0, abyData, nOffset, byData.Length)
+            nOffset += byData.Length * LEN_BYTE
         Next i
 
     End Sub

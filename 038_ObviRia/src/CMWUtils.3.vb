@@ -68,10 +68,10 @@ Partial Public Class CMWUtils
             End While
 
             Select Case nPeriodicity
-                Case enuPeriodicity.enuEOD
+                Case enuPeriodicity.enuPeriodDaily
                     ' Daily bars keep the calendar day but take the time of day from dValidDate.
                     MakeTradeDate = dDate.Date.Add(dValidDate.TimeOfDay)
-                Case enuPeriodicity.enuIntraday
+                Case enuPeriodicity.enuPeriodMinutes
                     ' \ converts the Double to Long, so seconds round to the nearest minute first.
                     ' The time then floors to a multiple of nCompression: 10:47 with 15 gives 647
                     ' \ 15 = 43, so 645 minutes, which is 10:45. An nCompression of 0 throws.
@@ -99,8 +99,8 @@ Partial Public Class CMWUtils
                 Case enuScanList.enuDOW30 : GetListNameFromId = "DOW30"
                 Case enuScanList.enuNASD100 : GetListNameFromId = "NASDAQ100"
                 Case enuScanList.enuFirst : GetListNameFromId = "DALRIZA100"
-                Case enuScanList.enuNIRV500 : GetListNameFromId = "DALRIZA500"
-                Case enuScanList.enuNIRV1000 : GetListNameFromId = "DALRIZA1000"
+                Case enuScanList.enuGALVEVAN500 : GetListNameFromId = "DALRIZA500"
+                Case enuScanList.enuGALVEVAN1000 : GetListNameFromId = "DALRIZA1000"
                 Case enuScanList.enuSP100 : GetListNameFromId = "SP100"
                 Case enuScanList.enuSP500 : GetListNameFromId = "SP500"
                 Case enuScanList.enuIndexes : GetListNameFromId = "INDEXES"
@@ -124,8 +124,8 @@ Partial Public Class CMWUtils
                 Case "DOW30" : GetListIdFromName = enuScanList.enuDOW30
                 Case "NASDAQ100" : GetListIdFromName = enuScanList.enuNASD100
                 Case "DALRIZA100" : GetListIdFromName = enuScanList.enuFirst
-                Case "DALRIZA500" : GetListIdFromName = enuScanList.enuNIRV500
-                Case "DALRIZA1000" : GetListIdFromName = enuScanList.enuNIRV1000
+                Case "DALRIZA500" : GetListIdFromName = enuScanList.enuGALVEVAN500
+                Case "DALRIZA1000" : GetListIdFromName = enuScanList.enuGALVEVAN1000
                 Case "SP100" : GetListIdFromName = enuScanList.enuSP100
                 Case "SP500" : GetListIdFromName = enuScanList.enuSP500
                 Case "INDEXES" : GetListIdFromName = enuScanList.enuIndexes

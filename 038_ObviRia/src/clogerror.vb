@@ -2,8 +2,8 @@ Imports System.Data.SqlClient
 
 Public Class CLogError
     
-    ' SQL Connection String 
-    Private Const msDSN As String = "Data Source=DBServer;Initial Catalog=WebCust;User ID=app_user;Password=<password>;Persist Security Info=True;Connect Timeout=15;Application Name=GeometryScans;"
+    ' SQL Connection String: the appSettings key LogErrorDSN, else the log database on this machine
+    Private Shared ReadOnly msDSN As String = CAppConfig.GetString("appSettings", "LogErrorDSN", "Data Source=127.0.0.1;Initial Catalog=WebCust;User ID=app_user;Password=<password>;Persist Security Info=True;Connect Timeout=15;Application Name=GeometryScans;")
 
     ' ---------------------------------------------------------------------------------
     ' PROCEDURE:    ProcessLogFileData
@@ -63,7 +63,7 @@ Public Class CLogError
                 ' HANDLE ANY EXCEPTIONS HERE
                 ' -----------------------------------------------------------------------------
             Catch ex As Exception
-                CEventLog.LogAppError("Log exception: {0}", enuEventCategory.Normal, 0, ex.ToString())
+                CEventLog.LogAppError("Log exception: {0}", enuEventCategory.enuOther, 0, ex.ToString())
             End Try
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)

@@ -3,8 +3,6 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
-Imports ZenveLor.modOTError
-
 Imports ObviRia.CFileLog
 
 ''' <summary>
@@ -14,8 +12,8 @@ Imports ObviRia.CFileLog
 ''' </summary>
 Public Class CCommManager
 
-    Private mListCommServer As ArrayList
-    Private mListCommClient As ArrayList
+    Private mListCommServer As New ArrayList
+    Private mListCommClient As New ArrayList
     Private msHostName As String
     Private msLocalIP() As String
 

@@ -15,6 +15,19 @@ Imports ZenveLor.modOTError
     Private maoListeners() As CListener
 
     '-----------------------------------------
+    ''' <summary>
+    ''' One listener per adapter; anPorts(i) holds the ports listened on at anAdapters(i).
+    ''' </summary>
+    Public Sub New(ByVal oProtocol As CProtocolBase, ByVal anAdapters() As Integer, ByVal anPorts()() As Integer, ByVal nMaxConnPolls As Integer, ByVal nMaxConnPerPoll As Integer)
+        MyBase.New(oProtocol, False, nMaxConnPolls, nMaxConnPerPoll)
+        Dim i As Integer
+
+        ReDim maoListeners(anAdapters.Length - 1)
+        For i = 0 To anAdapters.Length - 1
+            maoListeners(i) = New CListener(Me, anAdapters(i), anPorts(i))
+        Next
+    End Sub
+    '-----------------------------------------
     Default Public ReadOnly Property Adapter(ByVal nIndex As Integer) As Integer
         Get
             Dim sNativeInfo As String = String.Empty

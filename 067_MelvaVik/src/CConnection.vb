@@ -373,7 +373,7 @@ Partial Public Class CConnection
             'Check for connect timed out first
             If DateDiff(DateInterval.Second, mdBeginConnectTime, Now) <= mnConnectTimeout Then Exit Sub
             mdBeginConnectTime = System.DateTime.MinValue
-            Throw GetException(New CNSException("CheckConnectStatus", enuNSError.ERR_TIMEOUT, "Connect timeout"))
+            Throw GetException(New CNSException("CheckConnectStatus", enuNSError.enuTimeout, "Connect timeout"))
         Finally
             moSockLock.ReleaseReaderLock()
         End Try
@@ -928,6 +928,18 @@ Partial Public Class CConnection
         End If
     End Sub
 
+    ''' <summary>
+    ''' Tells the other side of an error: ReceiveFile and the protocols read the code from field 1
+    ''' and the description from field 2.
+    ''' </summary>
+    Public Sub SendError(ByVal nError As enuNSError, ByVal sDescription As String)
+        Dim oData As New CBinaryData
+        oData.Type = CByte(CBinaryData.enuDataTypes.NSError)
+        oData.SetByte(1, CByte(nError))
+        oData.SetString(2, sDescription)
+        QueueOutput(oData)
+    End Sub
+
     'Both Encryption and Compressing are optional parameters for the "bInCrypted" (and bInZipped)
     'But the "bOutCrypted" (and "bOutZipped") parameters are always returned correctly to indicate 
     'if the sent/received data was encrypted/compressed or not.
@@ -988,7 +1000,7 @@ Partial Public Class CConnection
                 moSockLock.AcquireWriterLock()
                 Try
                     If moSocket.Send(abyOutput, 0, nNumBytes, System.Net.Sockets.SocketFlags.None) <> nNumBytes Then
-                        Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CConnection.SendFile", enuNSError.ERR_COMM_SEND_DATA, "Failed to send the entire buffer to the client."))
+                        Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CConnection.SendFile", enuNSError.enuWinSock, "Failed to send the entire buffer to the client."))
                     End If
                 Finally
                     moSockLock.ReleaseWriterLock()
@@ -1021,7 +1033,7 @@ Partial Public Class CConnection
                         'Perform the send within a lock to make sure no other data
                         'is being sent to the client
                         If moSocket.Send(abyOutput, 0, nNumBytes, System.Net.Sockets.SocketFlags.None) <> nNumBytes Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CConnection.SendFile", enuNSError.ERR_COMM_SEND_DATA, "Failed to send the entire buffer to the client."))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CConnection.SendFile", enuNSError.enuWinSock, "Failed to send the entire buffer to the client."))
                         End If
                     Finally
                         moSockLock.ReleaseWriterLock()
@@ -1045,7 +1057,7 @@ Partial Public Class CConnection
                     'Perform the send within a lock to make sure no other data
                     'is being sent to the client
                     If moSocket.Send(abyOutput, 0, nNumBytes, System.Net.Sockets.SocketFlags.None) <> nNumBytes Then
-                        Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CConnection.SendFile", enuNSError.ERR_COMM_SEND_DATA, "Failed to send the entire buffer to the client."))
+                        Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CConnection.SendFile", enuNSError.enuWinSock, "Failed to send the entire buffer to the client."))
                     End If
                 Finally
                     moSockLock.ReleaseWriterLock()
@@ -1058,9 +1070,9 @@ Partial Public Class CConnection
             Throw GetException(e)
         Catch e As Exception
             If TypeOf e Is System.Net.Sockets.SocketException Then
-                SendError(enuNSError.SOCK_SEND_FILE, e.Message)
+                SendError(enuNSError.enuInternetError, e.Message)
             Else
-                SendError(enuNSError.ERR_COMM_SEND_FILE, e.Message)
+                SendError(enuNSError.enuSystemException, e.Message)
             End If
             Throw GetException(e)
         Finally
@@ -1094,7 +1106,7 @@ Partial Public Class CConnection
         End If
         Do While bEnd
             SendOutput()
-            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.ERR_COMM_SEND_DATA, "Client connection no longer connected."))
+            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.enuWinSock, "Client connection no longer connected."))
             nBufLen = Me.OutputBufferLength
             lClearBuffer = Now.Ticks
             ' The timeout fires only when the buffer length has not changed over a whole window of
@@ -1102,7 +1114,7 @@ Partial Public Class CConnection
             ' but moving peer never times out.
             If lClearBuffer - nStartTime > lTimeout Then
                 If nBufLen = nLastBufLen Then
-                    Throw GetException(New CNSException("SendFileOutput", enuNSError.ERR_TIMEOUT, "Sending data to client very slow. Disconnected from the server."))
+                    Throw GetException(New CNSException("SendFileOutput", enuNSError.enuTimeout, "Sending data to client very slow. Disconnected from the server."))
                 Else
                     nLastBufLen = nBufLen
                     nStartTime = Now.Ticks
@@ -1144,7 +1156,7 @@ Partial Public Class CConnection
                         ' name like "..\a.txt" resolves outside sPath and is rejected. The
                         ' comparison ignores case.
                         If Not sTargetFile.StartsWith(sBaseDir, StringComparison.OrdinalIgnoreCase) Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_DATA_BAD, "Bad file name received"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Bad file name received"))
                         End If
                         oFileStream = New FileStream(sTargetFile, FileMode.Create)
 
@@ -1153,18 +1165,18 @@ Partial Public Class CConnection
                         ' nPrevPktNum starts at 0, so packets must arrive as 1, 2, 3 with no gaps
                         ' or repeats.
                         If nPktNum - nPrevPktNum <> 1 Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_PKTS_OUT_OF_ORDER, "Packets received in wrong order"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Packets received in wrong order"))
                         End If
                         nStartOffset = oInput.GetInt(3)
                         ' Each chunk must start exactly where the file currently ends, so chunks
                         ' are written back to back.
                         If oFileStream.Position <> nStartOffset Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_POINTERS_BAD, "Server/client file offset doesn't match"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Server/client file offset doesn't match"))
                         End If
                         nNumBytes = oInput.GetInt(2)
                         abyData = oInput.GetByteArray(4)
                         If abyData.Length <> nNumBytes Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_DATA_BAD, "Bad data/packet length received"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Bad data/packet length received"))
                         End If
                         oFileStream.Write(abyData, 0, abyData.Length)
                         nNumPktsRcvd += 1
@@ -1177,11 +1189,11 @@ Partial Public Class CConnection
                         ' The bytes written must match the header length, and the packet count
                         ' must match the sender's count, before the file counts as received.
                         If nFileLen <> oFileStream.Length Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_DATA_BAD, "Bad data/packet length received"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Bad data/packet length received"))
                         End If
                         nNumPkts = oInput.GetInt(2)
                         If nNumPkts <> nNumPktsRcvd Then
-                            Throw GetException(New CNSException(enuEventClass.CategoryRunTimeError, enuEventCategory.CommData, "CCommData.ReceiveFile", enuNSError.ERR_COMM_RCV_FILE_INCOMPLETE, "Not all packets received"))
+                            Throw GetException(New CNSException(enuEventClass.enuFatal, enuEventCategory.enuCommunication, "CCommData.ReceiveFile", enuNSError.enuInternetError, "Not all packets received"))
                         End If
                         oFileStream.Close()
                         oFileStream = Nothing
@@ -1335,8 +1347,8 @@ Partial Public Class CConnection
         Dim dStartTime As DateTime = Now
         oInput = Nothing
         Do While Not Me.HasPendingCommData
-            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.ERR_COMM_DISCONNECTED, "Disconnected from server."))
-            If nTimeout < System.DateTime.Now.Subtract(dStartTime) Then Throw GetException(New CNSException("ReadInput", enuNSError.ERR_TIMEOUT, "Socket read timeout."))
+            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.enuServerDisconnect, "Disconnected from server."))
+            If nTimeout < System.DateTime.Now.Subtract(dStartTime) Then Throw GetException(New CNSException("ReadInput", enuNSError.enuTimeout, "Socket read timeout."))
             ' The timeout is checked before each 10 ms poll, so the total wait can exceed nTimeout
             ' by about one poll.
             AcceptInput(10000)
@@ -1350,8 +1362,8 @@ Partial Public Class CConnection
         Dim dStartTime As DateTime = Now
         oInput = Nothing
         Do While Not Me.HasPendingCommData
-            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.ERR_COMM_DISCONNECTED, "Disconnected from server."))
-            If nTimeout < System.DateTime.Now.Subtract(dStartTime) Then Throw GetException(New CNSException("ReadInput", enuNSError.ERR_TIMEOUT, "Socket read timeout."))
+            If Not Me.Connected Then Throw GetException(New CNSException(enuNSError.enuServerDisconnect, "Disconnected from server."))
+            If nTimeout < System.DateTime.Now.Subtract(dStartTime) Then Throw GetException(New CNSException("ReadInput", enuNSError.enuTimeout, "Socket read timeout."))
             AcceptInput(10000)
         Loop
         GetInput(oInput, False)

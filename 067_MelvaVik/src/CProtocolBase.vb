@@ -24,6 +24,12 @@ Public MustInherit Class CProtocolBase
     Protected msPerfCategory As String
     Protected msName As String
 
+    Public Sub New(ByVal oCommManager As CCommManager, ByVal sPerfCategory As String, ByVal sName As String)
+        moCommManager = oCommManager
+        msPerfCategory = sPerfCategory
+        msName = sName
+    End Sub
+
     ''' <summary>
     ''' The base only stores and returns this handler and never calls into it itself.
     ''' </summary>

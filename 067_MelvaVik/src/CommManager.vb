@@ -43,6 +43,25 @@ Imports ZenveLor
     Private moProcessDataThread As CThread
     Private moConnectThread As CThread
 
+    ''' <summary>
+    ''' A client pool also keeps connections waiting to be connected; nCapacity sizes the lists.
+    ''' </summary>
+    Public Sub New(ByVal oCommManager As CCommBase, ByVal bClient As Boolean, ByVal nCapacity As Integer)
+        Dim sPerfCategory As String = oCommManager.Protocol.PerfCategory
+
+        moCommManager = oCommManager
+        mbClient = bClient
+        mnCapacity = nCapacity
+        moListConnected = New SortedList(nCapacity)
+        moConnectedLock = New CNSLock(sPerfCategory, "Connected Connections", 10000)
+        moListToConnect = New SortedList(nCapacity)
+        moToConnectLock = New CNSLock(sPerfCategory, "ToConnect Connections", 10000)
+        moListDisconnected = New Queue(nCapacity)
+        moDisconnectedLock = New CNSLock(sPerfCategory, "Disconnected Connections", 10000)
+        moListNewConnections = New Queue(nCapacity)
+        moNewConnectionsLock = New CNSLock(sPerfCategory, "New Connections", 10000)
+    End Sub
+
     Public ReadOnly Property Count() As Integer
         Get
             Dim sEndFunc As String = "Property Get Count() As Integer"
@@ -407,7 +426,7 @@ Imports ZenveLor
             Dim oEx As Exception = ex
             CFileLog.LogException(oEx)
 
-            moCommManager.ConnectionError(oConnection, enuNSError.enuNSError_InternalError_UnexpectedException, oEx.ToString)
+            moCommManager.ConnectionError(oConnection, enuNSError.enuSystemException, oEx.ToString)
             oConnection.Disconnect()
 
             Return False
@@ -442,7 +461,7 @@ Imports ZenveLor
 
             oConnection.Disconnect()
 
-            moCommManager.ConnectionError(oConnection, enuNSError.enuNSError_InternalError_UnexpectedException, oEx.ToString)
+            moCommManager.ConnectionError(oConnection, enuNSError.enuSystemException, oEx.ToString)
 
             Return False
         End Try
@@ -525,6 +544,12 @@ End Class
 
     Private moListenThread As CThread
 
+    Public Sub New(ByVal oCommServer As CCommServer, ByVal nAdapter As Integer, ByVal anPorts() As Integer)
+        moCommServer = oCommServer
+        mnAdapter = nAdapter
+        manPorts = anPorts
+    End Sub
+
     Public ReadOnly Property Adapter() As Integer
         Get
             Dim sEndFunc As String = "Property Get Adapter() As Integer"
@@ -603,7 +628,7 @@ End Class
             Try
                 ' The host name is resolved again on every restart. mnAdapter is 1-based, so
                 ' adapter 1 binds AddressList(0).
-                oHostEntry = Dns.Resolve(Dns.GetHostName)
+                oHostEntry = Dns.Resolve(CAppConfig.GetString("appSettings", "ListenHost", Dns.GetHostName))
 
                 For nIdx = 0 To aoSocket.Length - 1
                     aoEndPoint(nIdx) = New IPEndPoint(oHostEntry.AddressList(mnAdapter - 1), manPorts(nIdx))

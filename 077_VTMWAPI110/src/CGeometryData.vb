@@ -10,6 +10,11 @@ Public Class CGeometryData
    Private matGeometry() As tGeometry
    Private mnCount As Integer
 
+   Friend Sub New(ByVal atGeometry() As tGeometry, ByVal nCount As Integer)
+      matGeometry = atGeometry
+      mnCount = nCount
+   End Sub
+
    Public ReadOnly Property Count() As Integer
       Get
          Dim sError As String = String.Empty

@@ -83,6 +83,51 @@ Inherits CConnectionHandler
       End Try
    End Sub
 
+   ''' <summary>
+   ''' anSymbolId holds server ids (CGeometryUpdate.FixSymbolsList). The request carries the transform
+   ''' set by SetTransform; the answer is a 32 record, then 34 records, then 33.
+   ''' </summary>
+   Public Sub RequestGeometryHistory(ByRef anSymbolId() As Integer, ByVal nCount As Integer, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+      Try
+         moHistLock.AcquireWriterLock(-1)
+
+         If mbConnected = False Then Exit Sub
+
+         manSymbolId = anSymbolId
+         mnPeriodicity = nPeriodicity
+         mnCompression = nCompression
+         mbHistStarted = False
+
+         Dim oData As New CBinaryData
+         With oData
+            .Type = enuScanData.enuGetHistory
+            .SetInt(enuGetHistory.enuCookie, moLogin.HistServerCookie)
+            .SetByte(enuGetHistory.enuPeriodicity, CByte(nPeriodicity))
+            .SetByte(enuGetHistory.enuCompression, CByte(nCompression))
+            .SetIntArray(enuGetHistory.enuListSymbolId, anSymbolId)
+            .SetShort(enuGetHistory.enuCount, CShort(nCount))
+            .SetDate(enuGetHistory.enuBeginDate, dBeginDate.ToUniversalTime)
+            .SetDate(enuGetHistory.enuEndDate, dEndDate.ToUniversalTime)
+            .SetByte(enuGetHistory.enuTrHeight, mtSettings.byHeight)
+            .SetByte(enuGetHistory.enuTrRadius, mtSettings.byRadius)
+            .SetByte(enuGetHistory.enuTrBodyColor, mtSettings.byBodyColor)
+            .SetByte(enuGetHistory.enuTrRoofColor, mtSettings.byRoofColor)
+            .SetByte(enuGetHistory.enuTrClockLeading, mtSettings.byClockLeading)
+            .SetByte(enuGetHistory.enuTrClockTrend, mtSettings.byClockTrend)
+         End With
+
+         moConnection.QueueOutput(oData)
+         moConnection.FlushOutput()
+
+      Catch Ex As Exception
+         Call CFileLog.LogException(Ex)
+
+         Throw Ex
+      Finally
+         moHistLock.ReleaseWriterLock()
+      End Try
+   End Sub
+
    Public Sub SetTransform(ByRef tSettings As tTransformSettings)
       mtSettings = tSettings
    End Sub

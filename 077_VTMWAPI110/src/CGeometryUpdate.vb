@@ -107,6 +107,47 @@ Imports System.Threading.Thread
     End Sub
 
     ' ==================================================================
+    ''' <summary>
+    ''' alId returns the client ids, ObviRia.tSymbol's FullKey (exchange included). The server id is
+    ''' its Key of symbol, country and type, which the server computes from the registration it is
+    ''' sent. While connected the new symbols are batched for DoEvents; OnLogon sends them all after
+    ''' each login.
+    ''' </summary>
+    Public Sub RegisterSymbols(ByRef asSymbols() As String, ByRef asCountry() As String, ByRef asExchange() As String, _
+        ByRef anSymbolType() As ZenveLor.enuSymbolType, ByVal nCount As Integer, ByRef alId() As Integer)
+
+        Dim nIndex As Integer
+        Dim tSymbol As tSymbol
+
+        Try
+            ReDim alId(nCount - 1)
+            SyncLock moListSymbol
+                For nIndex = 0 To nCount - 1
+                    tSymbol.Symbol = asSymbols(nIndex)
+                    tSymbol.Country = asCountry(nIndex)
+                    tSymbol.Exchange = asExchange(nIndex)
+                    tSymbol.Type = CByte(anSymbolType(nIndex))
+                    tSymbol.Id = ObviRia.tSymbol.FullKey(tSymbol.Symbol, tSymbol.Country, tSymbol.Exchange, tSymbol.Type)
+                    tSymbol.SrvId = ObviRia.tSymbol.Key(tSymbol.Symbol, tSymbol.Country, tSymbol.Type)
+                    alId(nIndex) = tSymbol.Id
+
+                    If Not moListSymbol.Contains(tSymbol.Id) Then
+                        moListSymbol.Add(tSymbol.Id, tSymbol)
+                        moMapIdSrvToClient(tSymbol.SrvId) = tSymbol.Id
+                        'schedule for registration
+                        If mbConnected Then moListRegister(tSymbol.Id) = tSymbol
+                    End If
+                Next
+                mdRegisterTime = Now()
+            End SyncLock
+
+        Catch Exc As Exception
+            CFileLog.LogException(Exc)
+        End Try
+
+    End Sub
+
+    ' ==================================================================
     Public Sub UnregisterSymbols(ByRef alId() As Integer, ByVal nCount As Integer)
 
         Dim nIndex As Integer
@@ -391,7 +432,7 @@ Imports System.Threading.Thread
             nIndexResp = 0
             For nIndex = 0 To nCount - 1
                 If moListSymbol.Contains(alId(nIndex)) Then
-                    tSymbol = moListSymbol.GetByIndex(nIndex)
+                    tSymbol = moListSymbol(alId(nIndex))
                     alId(nIndexResp) = tSymbol.SrvId
                     nIndexResp += 1
                 End If

@@ -8,9 +8,7 @@ Imports VelnoMex.modAppUtils
 ''' <summary>
 ''' CMWAPILib handles various initialization tasks
 ''' </summary>
-<ClassInterfaceAttribute(ClassInterfaceType.None)> _
 <ComClass("93BE07F3-2238-4284-9CC6-CEB7581F4A57", "3D855A56-F33C-4554-B60D-6D3A7B28979E")> _
-<Guid("93BE07F3-2238-4284-9CC6-CEB7581F4A57")> _
 Public Class CMWAPILib
 
     ''' <summary>

@@ -38,6 +38,15 @@ Public Class CServerScanAPI
   Private mbLoggedOn As Boolean
 
 
+  Public Sub New()
+    MyBase.New()
+    moCommManager = New CCommManager
+    moLogin = New CLogin(moCommManager, Me)
+    moGeometryUpd = New CGeometryUpdate(moCommManager, Me, moLogin)
+    moGeometryHist = New CGeometryHistory(moCommManager, Me, moLogin, moGeometryUpd)
+    moListPC = New SortedList
+  End Sub
+
   Public Event OnLogon(ByVal nStatus As enuNSError)
   Public Event OnConnect()
   Public Event OnDisconnect(ByVal nError As enuNSError)
@@ -350,7 +359,7 @@ Public Class CServerScanAPI
     End Try
   End Sub
 
-  Public Sub RegisterList(ByVal nList As enuScanList)
+  Public Sub RegisterList(ByVal nList As ObviRia.enuScanList)
     Dim _nativeException As String = String.Empty
     ' Unexpected exception safety net.
     Try
@@ -365,7 +374,7 @@ Public Class CServerScanAPI
     End Try
   End Sub
 
-  Public Sub UnregisterList(ByVal nList As enuScanList)
+  Public Sub UnregisterList(ByVal nList As ObviRia.enuScanList)
     Dim _nativeException As String = String.Empty
     ' Unexpected exception safety net.
     Try

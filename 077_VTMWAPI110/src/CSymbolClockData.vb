@@ -12,6 +12,11 @@ Imports ZenveLor
 	
     Private matClock() As tSymbolClock
 	Private mnCount As Integer
+
+    Friend Sub New(ByVal atClock() As tSymbolClock, ByVal nCount As Integer)
+        matClock = atClock
+        mnCount = nCount
+    End Sub
 	
 	Public ReadOnly Property Count As Integer
         Get

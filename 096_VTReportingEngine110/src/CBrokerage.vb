@@ -184,7 +184,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageAccountReport, ACCOUNT_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioAccountSummary, ACCOUNT_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -214,7 +214,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageOpenPositionReport, OPEN_POSITION_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioOpenPositions, OPEN_POSITION_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -246,7 +246,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageClosedPositionReport, CLOSED_POSITION_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioClosedPositions, CLOSED_POSITION_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -274,7 +274,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageClosedPositionReport, OPEN_ORDER_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioClosedPositions, OPEN_ORDER_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -304,7 +304,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageTransactionReport, TRANSACTION_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioTransactionHistory, TRANSACTION_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -337,7 +337,7 @@ Public Class CBrokerage
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuBrokerageScheduleD, SCHEDULE_D_TITLE, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuPortfolioScheduleD, SCHEDULE_D_TITLE, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

@@ -50,7 +50,7 @@ Public Class CConsensusSampleReport
             End With
 
             ' show the report
-            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuConsensusResultsReport, sTitle, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReportDoc, enuReportTypes.enuConsensusReport, sTitle, Nothing, bPrint, True)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace _
                  & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

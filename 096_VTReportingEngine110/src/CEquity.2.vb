@@ -90,7 +90,7 @@ Partial Public Class CEquity
                 If ((mdLastMinDate.CompareTo(dMinDate) = 0) And (mdLastMaxDate.CompareTo(dMaxDate) = 0)) Then
                     If (mnLastTradeSource.CompareTo(oParameters.nTradeSource) = 0) Then
                         Select Case oParameters.nTradeSource
-                            Case enuSymbolSource.Account
+                            Case enuSymbolSource.enuPortfolio
                                 If (StrComp(msLastAccount, oParameters.sAccount, CompareMethod.Text) <> 0) Then
                                     Exit Function
                                 Else
@@ -99,7 +99,7 @@ Partial Public Class CEquity
                                     Return True
                                 End If
 
-                            Case enuSymbolSource.Symbol
+                            Case enuSymbolSource.enuSymbol
                                 If Not ((StrComp(msLastSymbol, oParameters.sSymbol, CompareMethod.Text) = 0) And (StrComp(msLastStrategy, oParameters.sStrategy, CompareMethod.Text) = 0) _
                                     And (mnLastPeriodicity.CompareTo(oParameters.nPeriodicity) = 0) And (mnLastCompression.CompareTo(oParameters.nCompression) = 0)) Then
                                     Exit Function
@@ -109,7 +109,7 @@ Partial Public Class CEquity
                                     Return True
                                 End If
 
-                            Case enuSymbolSource.List
+                            Case enuSymbolSource.enuSymbolList
                                 If Not ((StrComp(msLastList, oParameters.sList, CompareMethod.Text) = 0) And (StrComp(msLastStrategy, oParameters.sStrategy, CompareMethod.Text) = 0) _
                                     And (mnLastPeriodicity.CompareTo(oParameters.nPeriodicity) = 0) And (mnLastCompression.CompareTo(oParameters.nCompression) = 0)) Then
                                     Exit Function
@@ -159,7 +159,7 @@ Partial Public Class CEquity
         '       and creates pseudo equity curve for them.
 
         Select Case oParameters.nTradeSource
-            Case enuSymbolSource.Account
+            Case enuSymbolSource.enuPortfolio
                 Call oSignalWatch.GetSimulationOrdersFromPortfolio(oParameters.sAccount, aoAllEquityOrders)
                 bSuccess = FilterPortfolioOrders(oParameters, dMinDate, dMaxDate, aoAllEquityOrders, aoEquityOrders)
                 ' The account path groups trades by symbol, replacing the empty collection made
@@ -167,14 +167,14 @@ Partial Public Class CEquity
                 colTradesByTradeID = CreateTradesByID(aoEquityOrders)
 
 
-            Case enuSymbolSource.Symbol
+            Case enuSymbolSource.enuSymbol
                 bSuccess = LoadStrategyOrders(oParameters, oParameters.sStrategy, oParameters.sSymbol, _
                  dMinDate, dMaxDate, aoEquityOrders, colTradesByTradeID, dOptimalF, String.Empty)
 
                 SortEquityOrders(aoEquityOrders, oParameters.atSortOrder, oParameters.bReuseIntradayMoney)
 
 
-            Case enuSymbolSource.List
+            Case enuSymbolSource.enuSymbolList
                 goProcess.ProcessMajor = TL("Loading equity simulation orders.")
 
                 ' A positive setting runs the configured strategy/list pairs in order. Otherwise
@@ -238,11 +238,11 @@ Partial Public Class CEquity
         oOrders.LoadOrders(oParameters.nPeriodicity, oParameters.nCompression)
 
         ' Alpha and orders are only computed when the filtered range has at least one trade.
-        bSuccess = (oOrders.NumberofTrades(sSymbol, dMinDate, dMaxDate, enuTradeTypes.Both, oParameters.bAdvisorFilter, CInt(oParameters.fAdvisorFilter)) > 0)
+        bSuccess = (oOrders.NumberofTrades(sSymbol, dMinDate, dMaxDate, enuTradeTypes.enuBoth, oParameters.bAdvisorFilter, CInt(oParameters.fAdvisorFilter)) > 0)
         If (bSuccess) Then
             'Alpha needs to be calculated on all trades that would complete
             'set of trades within selected date range.
-            dOptimalF = oOrders.OptimalAlpha(sSymbol, dMinDate, dMaxDate, enuTradeTypes.Both)
+            dOptimalF = oOrders.OptimalAlpha(sSymbol, dMinDate, dMaxDate, enuTradeTypes.enuBoth)
 
             'Get the equity order data for the strategy/symbol/list
             aoEquityOrders = GetEquityOrders(oOrders, sSymbol, oParameters.bAdvisorFilter, CInt(oParameters.fAdvisorFilter), dMinDate, dMaxDate, sStrategy, colTradesByTradeID)
@@ -336,7 +336,7 @@ Partial Public Class CEquity
         Dim lMaxOrders As Integer
 
         'Get order records filtered down
-        aoOrderData = oOrders.FilterOrderData(sSymbol, dMinDate, dMaxDate, enuTradeTypes.Both, bAdvisorFilter, nAdvisorLevel)
+        aoOrderData = oOrders.FilterOrderData(sSymbol, dMinDate, dMaxDate, enuTradeTypes.enuBoth, bAdvisorFilter, nAdvisorLevel)
 
         If Not (aoOrderData Is Nothing) Then
             If (aoOrderData.Length > 0) Then
@@ -427,7 +427,7 @@ Partial Public Class CEquity
                                     'AlphaScore comes off indicator engine directly now, not from portfolio.
                                     aoOrders(lCurLegPosition).tBTStats = oOrderData.tBTStats
 
-                                    If aoOrders(lCurLegPosition).nBaseSymbolType = enuSymbolType.Spread Then
+                                    If aoOrders(lCurLegPosition).nBaseSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                                         aoOrders(lCurLegPosition).dPriceFactor = oOrder.aoOrderTradePlan(j).dPriceFactor
                                         aoOrders(lCurLegPosition).dMargin = oOrder.aoOrderTradePlan(j).dMargin
                                     Else
@@ -456,7 +456,7 @@ Partial Public Class CEquity
                                     ' error does not hide a flat position. A buy of 100 then a
                                     ' sell of -100 nets 0, which marks the second order as the
                                     ' exit.
-                                    adLegLastOrder(aoOrders(lCurLegPosition).nLegID) += Math.Round(CDouble(aoOrders(lCurLegPosition).fQuantity), 3)
+                                    adLegLastOrder(aoOrders(lCurLegPosition).nLegID) += Math.Round(CDbl(aoOrders(lCurLegPosition).fQuantity), 3)
                                     adLegLastOrder(aoOrders(lCurLegPosition).nLegID) = Math.Round(adLegLastOrder(aoOrders(lCurLegPosition).nLegID), 3)
                                     aoOrders(lCurLegPosition).bExit = (Not aoOrders(lCurLegPosition).bNewPosition AndAlso (Math.Abs(adLegLastOrder(aoOrders(lCurLegPosition).nLegID)) <= 0.001))
 

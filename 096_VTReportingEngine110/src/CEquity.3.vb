@@ -33,7 +33,7 @@ Partial Public Class CEquity
         If dExchangeRate = 0 Then dExchangeRate = 1.0#
         ' Futures always use the entry price as margin. Other symbols use Margin when it is
         ' positive and fall back to the full entry price.
-        If oEntry.SymbolType = enuSymbolType.Future Then
+        If oEntry.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
             dMargin = oEntry.EntryPrice
         Else
             dMargin = TIIf(oEntry.Margin > 0, oEntry.Margin, CDbl(oEntry.EntryPrice))
@@ -248,19 +248,19 @@ Partial Public Class CEquity
 
         If nPeriods >= 12 Then
             'Yearly
-            ePeriod = enuPeriodicity.preYearly
+            ePeriod = enuPeriodicity.enuPeriodYearly
             dtReturn = New Date(dtStart.Year, 1, 1)
             dtPeriodEnd = dtReturn.AddYears(1)
         ElseIf nPeriods >= 6 Then
             'Quarterly
-            ePeriod = enuPeriodicity.preQuarterly
+            ePeriod = enuPeriodicity.enuPeriodQuarterly
             ' This rounds down to the first month of the quarter. Example: month 5 gives 1 + (4 \
             ' 3) * 3 = 4, which is April.
             dtReturn = New Date(dtStart.Year, 1 + (((dtStart.Month - 1) \ 3) * 3), 1)
             dtPeriodEnd = dtReturn.AddMonths(3)
         Else
             'Monthly
-            ePeriod = enuPeriodicity.preMonthly
+            ePeriod = enuPeriodicity.enuPeriodMonthly
             dtReturn = New Date(dtStart.Year, dtStart.Month, 1)
             dtPeriodEnd = dtReturn.AddMonths(1)
         End If
@@ -278,13 +278,13 @@ Partial Public Class CEquity
         End If
 
         Select Case ePeriod
-            Case enuPeriodicity.preYearly
+            Case enuPeriodicity.enuPeriodYearly
                 ' This counts calendar years touched, inclusive. Example: 2019 to 2021 gives 3.
                 nReturnCount = dtEnd.Year - dtStart.Year + 1
-            Case enuPeriodicity.preQuarterly
+            Case enuPeriodicity.enuPeriodQuarterly
                 ' Example: nPeriods = 7 gives 7 \ 3 + 1 = 3 quarters.
                 nReturnCount = (nPeriods \ 3) + 1
-            Case enuPeriodicity.preMonthly
+            Case enuPeriodicity.enuPeriodMonthly
                 nReturnCount = nPeriods + 1
         End Select
 
@@ -294,14 +294,14 @@ Partial Public Class CEquity
 
         For nIndex = 0 To nReturnCount - 1
             Select Case ePeriod
-                Case enuPeriodicity.preYearly
+                Case enuPeriodicity.enuPeriodYearly
                     oStat.asReturnLabel(nIndex) = dtReturn.Year.ToString
                     dtReturn = dtReturn.AddYears(1)
-                Case enuPeriodicity.preQuarterly
+                Case enuPeriodicity.enuPeriodQuarterly
                     oStat.asReturnLabel(nIndex) = "Q" & ((dtReturn.Month - 1) \ 3) + 1 & " " & dtReturn.Year.ToString
                     dtReturn = dtReturn.AddMonths(3)
 
-                Case enuPeriodicity.preMonthly
+                Case enuPeriodicity.enuPeriodMonthly
                     oStat.asReturnLabel(nIndex) = Format(dtReturn, "MMM yyyy")
                     dtReturn = dtReturn.AddMonths(1)
             End Select
@@ -657,8 +657,8 @@ Partial Public Class CEquity
                 If aoEntryDetails(nDetailsCursor).oTradeOnSymbolX IsNot Nothing Then sSymbol = aoEntryDetails(nDetailsCursor).oTradeOnSymbolX.sSymbol
                 ' Options, whether traded directly or through oTradeOnSymbolX, are turned into the
                 ' short contract description before comparing.
-                If (aoEntryDetails(nDetailsCursor).oTradeOnSymbolX Is Nothing AndAlso aoEntryDetails(nDetailsCursor).SymbolType = enuSymbolType.Option) OrElse _
-                   (aoEntryDetails(nDetailsCursor).oTradeOnSymbolX IsNot Nothing AndAlso aoEntryDetails(nDetailsCursor).oTradeOnSymbolX.nSymbolType = enuSymbolType.Option) Then
+                If (aoEntryDetails(nDetailsCursor).oTradeOnSymbolX Is Nothing AndAlso aoEntryDetails(nDetailsCursor).SymbolType = enuSymbolType.enuSymbolTypeOption) OrElse _
+                   (aoEntryDetails(nDetailsCursor).oTradeOnSymbolX IsNot Nothing AndAlso aoEntryDetails(nDetailsCursor).oTradeOnSymbolX.nSymbolType = enuSymbolType.enuSymbolTypeOption) Then
                     sSymbol = OptionContractDescriptionShort(sSymbol, True, False)
                 End If
                 ' CompareMethod.Text makes the symbol match case-insensitive.
@@ -671,7 +671,7 @@ Partial Public Class CEquity
                     ' because the division is in Double.
                     dblGainLoss = CDbl(drDetails("GainLoss")) / aoEntryDetails(nDetailsCursor).Investment
                     ' Futures percentages are scaled by the run's margin when one is set.
-                    If aoEntryDetails(nDetailsCursor).SymbolType = enuSymbolType.Future AndAlso oEquity.dMargin > 0 Then dblGainLoss *= oEquity.dMargin
+                    If aoEntryDetails(nDetailsCursor).SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso oEquity.dMargin > 0 Then dblGainLoss *= oEquity.dMargin
                     drDetails("GainLossPercent") = dblGainLoss
                     drDetails("CurrentEquity") = aoEntryDetails(nDetailsCursor).CurrentEquity
                     ' This commits the edit so the row is no longer marked Modified.

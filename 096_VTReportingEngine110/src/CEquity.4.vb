@@ -81,7 +81,7 @@ Partial Public Class CEquity
                 ' 2.5.
                 dMarginAdj = tEntry.NetProfit / (oTradeInfo.dMargin * Math.Abs(oTradeInfo.dblEntryShares))
 
-                If tEntry.SymbolType = enuSymbolType.Stock AndAlso dEquityMargin > 0 Then
+                If tEntry.SymbolType = enuSymbolType.enuSymbolTypeStock AndAlso dEquityMargin > 0 Then
                     dMarginAdj = dMarginAdj * dEquityMargin
                 End If
 
@@ -93,7 +93,7 @@ Partial Public Class CEquity
         End If
 
         If tEntry.oTradeOnSymbolX Is Nothing Then
-            If tEntry.SymbolType = enuSymbolType.Options Then
+            If tEntry.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 oRow("Symbol") = modOptionsUtils.OptionContractDescriptionShort(tEntry.Symbol, True, False)
             Else
                 oRow("Symbol") = tEntry.Symbol
@@ -103,7 +103,7 @@ Partial Public Class CEquity
             oRow("Exchange") = tEntry.Exchange
             oRow("SymbolType") = tEntry.SymbolType
         Else
-            If tEntry.oTradeOnSymbolX.nSymbolType = enuSymbolType.Options Then
+            If tEntry.oTradeOnSymbolX.nSymbolType = enuSymbolType.enuSymbolTypeOption Then
                 oRow("Symbol") = modOptionsUtils.OptionContractDescriptionShort(tEntry.oTradeOnSymbolX.sSymbol, True, False)
             Else
                 oRow("Symbol") = tEntry.oTradeOnSymbolX.sSymbol
@@ -772,7 +772,7 @@ Partial Public Class CEquity
         tEntry.SymbolType = nSymbolType
         If oTradeOnSymbolX IsNot Nothing Then
             tEntry.oTradeOnSymbolX = oTradeOnSymbolX.Clone
-            If oTradeOnSymbolX.nSymbolType = enuSymbolType.Options Then
+            If oTradeOnSymbolX.nSymbolType = enuSymbolType.enuSymbolTypeOption Then
                 ' For an options position the share count is divided by 100 and truncated toward
                 ' zero: 250 becomes 2 and -250 becomes -2.
                 dShares = Fix(dShares / 100)

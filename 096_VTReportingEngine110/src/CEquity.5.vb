@@ -328,15 +328,15 @@ Partial Public Class CEquity
             Dim sTradeSource As String
             Dim sSymbol As String
 
-            If oParameters.nTradeSource = enuSymbolSource.SYMBOL Then
+            If oParameters.nTradeSource = enuSymbolSource.enuSymbol Then
                 sSymbol = oParameters.sSymbol
             Else
                 sSymbol = "All Symbols"
             End If
 
-            If oParameters.nTradeSource = enuSymbolSource.SYMBOL Then
+            If oParameters.nTradeSource = enuSymbolSource.enuSymbol Then
                 sTradeSource = "Symbol"
-            ElseIf oParameters.nTradeSource = enuSymbolSource.ACCOUNT Then
+            ElseIf oParameters.nTradeSource = enuSymbolSource.enuPortfolio Then
                 sTradeSource = oParameters.sAccount
             Else
                 sTradeSource = oParameters.sList
@@ -379,7 +379,7 @@ Partial Public Class CEquity
                 ' In testing mode the report is created, shown, closed and disposed straight away,
                 ' and no message boxes appear.
                 If bTesting Then
-                    moForm = CCrystalUtils.ShowReport(moReport, enuReportTypes.rptEquityTradesReport, ACCOUNT_TITLE, oFields, bPrint, False)
+                    moForm = CCrystalUtils.ShowReport(moReport, enuReportTypes.enuTradeReport, ACCOUNT_TITLE, oFields, bPrint, False)
                     moForm.WindowState = FormWindowState.Maximized
                     moForm.Refresh()
                     moForm.Close()
@@ -387,7 +387,7 @@ Partial Public Class CEquity
                     moReport.Close()
                     CType(moReport, System.ComponentModel.Component).Dispose()
                 Else
-                    CCrystalUtils.ShowReport(moReport, enuReportTypes.rptEquityTradesReport, ACCOUNT_TITLE, oFields, bPrint, True)
+                    CCrystalUtils.ShowReport(moReport, enuReportTypes.enuTradeReport, ACCOUNT_TITLE, oFields, bPrint, True)
                 End If
             Else
                 If Not bTesting Then MsgBox(TL("There are no closed or open positions for the " & sTableName & " method."), MsgBoxStyle.Exclamation, TL("Portfolio Simulation"))
@@ -417,15 +417,15 @@ Partial Public Class CEquity
             Else
                 'Equity Trades Statistics Report
                 sTitle = "Equity Trades Statistics Report"
-                If oParameters.nTradeSource = enuSymbolSource.SYMBOL Then
+                If oParameters.nTradeSource = enuSymbolSource.enuSymbol Then
                     sSymbol = oParameters.sSymbol
                 Else
                     sSymbol = "All Symbols"
                 End If
 
-                If oParameters.nTradeSource = enuSymbolSource.SYMBOL Then
+                If oParameters.nTradeSource = enuSymbolSource.enuSymbol Then
                     sTradeSource = "Symbol"
-                ElseIf oParameters.nTradeSource = enuSymbolSource.ACCOUNT Then
+                ElseIf oParameters.nTradeSource = enuSymbolSource.enuPortfolio Then
                     sTradeSource = oParameters.sAccount
                 Else
                     sTradeSource = oParameters.sList
@@ -460,7 +460,7 @@ Partial Public Class CEquity
                 If aoStats.Length > 10 Then moReport.SetParameterValue("Method11", (aoStats(10).sMethodName)) Else moReport.SetParameterValue("Method11", "None")
 
                 If bTesting Then
-                    moForm = CCrystalUtils.ShowReport(moReport, enuReportTypes.rptEquityStatisticsReport, ACCOUNT_TITLE, Nothing, bPrint, False)
+                    moForm = CCrystalUtils.ShowReport(moReport, enuReportTypes.enuTradesStatsReport, ACCOUNT_TITLE, Nothing, bPrint, False)
                     moForm.WindowState = FormWindowState.Maximized
                     moForm.Refresh()
                     moForm.Close()
@@ -468,7 +468,7 @@ Partial Public Class CEquity
                     moReport.Close()
                     CType(moReport, System.ComponentModel.Component).Dispose()
                 Else
-                    CCrystalUtils.ShowReport(moReport, enuReportTypes.rptEquityStatisticsReport, ACCOUNT_TITLE, Nothing, bPrint, True)
+                    CCrystalUtils.ShowReport(moReport, enuReportTypes.enuTradesStatsReport, ACCOUNT_TITLE, Nothing, bPrint, True)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)

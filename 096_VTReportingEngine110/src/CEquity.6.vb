@@ -18,11 +18,6 @@ Partial Public Class CEquity
 #End Region
 
 #Region "Constants"
-	''' <summary>
-	''' An OLE Automation date counts in days, so 1 / 172800 of a day (about 5.8E-6) is half a
-	''' second. Dates closer than this count as equal in the binary search.
-	''' </summary>
-	Private Const DATE_EPSILON As Double = 1# / (60 * 60 * 24 * 2) ' Within half a second
 
 #End Region
 
@@ -378,7 +373,7 @@ Partial Public Class CEquity
     ''' </summary>
     Private Function GetKey(ByVal oEquityOrder As CEquityOrder, ByVal bUniqueForResults As Boolean) As String
         GetKey = oEquityOrder.sSymbol & "-" & oEquityOrder.sCountry & "-" & oEquityOrder.sExchange & "-" & oEquityOrder.nSymbolType & "-" & oEquityOrder.nBaseSymbolType
-        If oEquityOrder.nBaseSymbolType = enuSymbolType.MASTER OrElse oEquityOrder.nBaseSymbolType = enuSymbolType.BasketStock Then
+        If oEquityOrder.nBaseSymbolType = enuSymbolType.enuSymbolTypeComposite OrElse oEquityOrder.nBaseSymbolType = enuSymbolType.enuCustomBasket Then
             ' The type is master, therefore, we need to add the base symbol of the principal on which to simulate
             GetKey = GetKey & "-" & oEquityOrder.sBaseSymbol
         End If
@@ -402,7 +397,7 @@ Partial Public Class CEquity
     ''' </summary>
     Private Function GetKey(ByVal oEntry As CEntryDetails, ByVal bUniqueForResults As Boolean) As String
         GetKey = oEntry.Symbol & "-" & oEntry.Country & "-" & oEntry.Exchange & "-" & oEntry.SymbolType & "-" & oEntry.BaseSymbolType
-        If oEntry.BaseSymbolType = enuSymbolType.MASTER OrElse oEntry.BaseSymbolType = enuSymbolType.BasketStock Then
+        If oEntry.BaseSymbolType = enuSymbolType.enuSymbolTypeComposite OrElse oEntry.BaseSymbolType = enuSymbolType.enuCustomBasket Then
             ' The type is master, therefore, we need to add the base symbol of the principal on which to simulate
             GetKey = GetKey & "-" & oEntry.BaseSymbol
         End If
@@ -479,7 +474,7 @@ Partial Public Class CEquity
         ' the shared object, so it loads once per key. The trade-on symbol's type decides when one
         ' is given; otherwise the symbol's own type decides.
         If GetDP.OptionData Is Nothing Then
-            If (oTradeOnSymbolX IsNot Nothing AndAlso oTradeOnSymbolX.nSymbolType = enuSymbolType.optionable) OrElse (oTradeOnSymbolX Is Nothing AndAlso nSymbolType = enuSymbolType.optionable) Then
+            If (oTradeOnSymbolX IsNot Nothing AndAlso oTradeOnSymbolX.nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquity) OrElse (oTradeOnSymbolX Is Nothing AndAlso nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquity) Then
                 ' This optionable is the underlying and does not have the options data loaded.  Load it.
                 GetDP.OptionData = goOptionsDataManager.LoadOptionable(sSymbol, sCountry, sExchange, nSymbolType)
             End If

@@ -252,20 +252,20 @@ Partial Public Class CEquity
 
             'Determine the date range we need to run...
             Select Case oParameters.nTestPeriod
-                Case enuSimulationPeriod.BACKTEST
+                Case enuSimulationPeriod.enuBackTest
                     dStartDate = oParameters.dBTStartDate
                     dEndDate = oParameters.dBTEndDate
 
                 ' The forward test starts at the back-test end date, not the day after it.
-                Case enuSimulationPeriod.FORWARDTEST
+                Case enuSimulationPeriod.enuForwardTest
                     dStartDate = oParameters.dBTEndDate
                     dEndDate = oParameters.dFTEndDate
 
-                Case enuSimulationPeriod.ENTIRETEST
+                Case enuSimulationPeriod.enuBoth
                     dStartDate = oParameters.dBTStartDate
                     dEndDate = oParameters.dFTEndDate
 
-                Case enuSimulationPeriod.DATE_RANGE
+                Case enuSimulationPeriod.enuDateRange
                     dStartDate = oParameters.dStartDate
                     dEndDate = oParameters.dEndDate
             End Select 'Determine the begin and end date for the optimization
@@ -294,7 +294,7 @@ Partial Public Class CEquity
                 If bOK Then madSimDates = CreateDates(dStartDate, _
                                                       dEndDate, _
                                                       oTradePeriod)
-            ElseIf (oParameters.nTradeSource = enuSymbolSource.CRITERIA) Then
+            ElseIf (oParameters.nTradeSource = enuSymbolSource.enuSymbolList) Then
                 ' Reused criteria orders are re-sorted with the current sort order and
                 ' intraday-money flag before simulating.
                 Call SortEquityOrders(maoEquityOrders, oParameters.atSortOrder, oParameters.bReuseIntradayMoney)
@@ -613,7 +613,7 @@ Partial Public Class CEquity
             Dim dMinInvestment As Double = DetermineMinInvestment(oParameters, dMargin, oEquityDetails.dCurrentEquity)
             dInvestment = oSimulation.CalculateInvestment(oDP, oParameters, oEquityDetails, aoEquityOrder, dMargin, aoAllEquityOrder)
             'convert to dollars for non-pct simulations
-            If oSimulation.PositionUnit = enuPositionUnit.PERCENTAGE Then dInvestment *= dMargin   'dollar investments are not multiplied by margin
+            If oSimulation.PositionUnit = enuPositionUnit.enuShares Then dInvestment *= dMargin   'dollar investments are not multiplied by margin
 
             ' Buying power is scaled by the margin at leverage 1 over the margin at the
             ' configured leverage. For example, margins of 50 and 25 turn a buying power of
@@ -656,7 +656,7 @@ Partial Public Class CEquity
 
             ' Example: 250 shares become 2 lots and the remaining 50 are dropped. dInvestment
             ' below then becomes 2 * dMargin.
-            If (oEquityOrder.nSymbolType = enuSymbolType.NONIDXOPTION) Then
+            If (oEquityOrder.nSymbolType = enuSymbolType.enuSymbolTypeOption) Then
                 'Options are always in 100 shares lots so shares will have to be adjusted accordingly
                 dOrderShares = Fix(dOrderShares / 100)
             End If

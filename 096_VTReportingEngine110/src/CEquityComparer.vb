@@ -143,41 +143,41 @@ Public Class CEquityComparer
         Try
             
             Select Case nCompareType
-                Case enuPortSimCompareField.ecfNone
+                Case enuPortSimCompareField.enuNone
                     nComp = 0                    'these are sub sorted as trades are qued
-                Case enuPortSimCompareField.ecfSymbol_
+                Case enuPortSimCompareField.enuSymbol
                     nComp = oOrderX.sSymbol.CompareTo(oOrderY.sSymbol)
-                Case enuPortSimCompareField.ecfExchange_
+                Case enuPortSimCompareField.enuExchange
                     nComp = oOrderX.sExchange.CompareTo(oOrderY.sExchange)
-                Case enuPortSimCompareField.ecfStrategy_
+                Case enuPortSimCompareField.enuStrategy
                     nComp = oOrderX.sStrategy.CompareTo(oOrderY.sStrategy)
                 ' Negated, so with bAscending True long orders sort ahead of short ones.
-                Case enuPortSimCompareField.ecfSignalDirection_
+                Case enuPortSimCompareField.enuLongShort
                     'The following sort in this order (-1=short, 0=neutral, 1=long) thus reverse
                     nComp = (-1 * oOrderX.bLong.CompareTo(oOrderY.bLong))
-                Case enuPortSimCompareField.ecfBTAPR_
+                Case enuPortSimCompareField.enuBTAPR
                     nComp = oOrderX.tBTStats.btapr.CompareTo(oOrderY.tBTStats.btapr)
-                Case enuPortSimCompareField.ecfBTHitrate_
+                Case enuPortSimCompareField.enuBTHR
                     nComp = oOrderX.tBTStats.bthr.CompareTo(oOrderY.tBTStats.bthr)
-                Case enuPortSimCompareField.ecfADV_
+                Case enuPortSimCompareField.enuAdvisor
                     nComp = oOrderX.nADV.CompareTo(oOrderY.nADV)
-                Case enuPortSimCompareField.ecfBTNetProfit_
+                Case enuPortSimCompareField.enuBTNetProfit
                     nComp = oOrderX.tBTStats.btnp.CompareTo(oOrderY.tBTStats.btnp)
-                Case enuPortSimCompareField.ecfBTAvgProfitPerTrade_
+                Case enuPortSimCompareField.enuBTAvgProfitPerTrade
                     nComp = oOrderX.tBTStats.fBTAvgPerTrade.CompareTo(oOrderY.tBTStats.fBTAvgPerTrade)
-                Case enuPortSimCompareField.ecfBTNumLongs_
+                Case enuPortSimCompareField.enuBTNumLongs
                     nComp = oOrderX.tBTStats.btnl.CompareTo(oOrderY.tBTStats.btnl)
-                Case enuPortSimCompareField.ecfBTNumShorts_
+                Case enuPortSimCompareField.enuBTNumShorts
                     nComp = oOrderX.tBTStats.btns.CompareTo(oOrderY.tBTStats.btns)
-                Case enuPortSimCompareField.ecfBTNumTrades_
+                Case enuPortSimCompareField.enuBTNumTrades
                     nComp = oOrderX.tBTStats.btnt.CompareTo(oOrderY.tBTStats.btnt)
-                Case enuPortSimCompareField.ecfBTNumProfitableLongs_
+                Case enuPortSimCompareField.enuBTNumProfitableLongs
                     nComp = oOrderX.tBTStats.btpl.CompareTo(oOrderY.tBTStats.btpl)
-                Case enuPortSimCompareField.ecfBTNumProfitableShorts_
+                Case enuPortSimCompareField.enuBTNumProfitableShorts
                     nComp = oOrderX.tBTStats.btps.CompareTo(oOrderY.tBTStats.btps)
-                Case enuPortSimCompareField.ecfBTNumProfitableTrades_
+                Case enuPortSimCompareField.enuBTNumProfitableTrades
                     nComp = oOrderX.tBTStats.btpt.CompareTo(oOrderY.tBTStats.btpt)
-                Case enuPortSimCompareField.ecfBTTotalTimeInMkt_
+                Case enuPortSimCompareField.enuBTNumDaysInTrade
                     nComp = oOrderX.tBTStats.bttdays.CompareTo(oOrderY.tBTStats.bttdays)
             End Select
             
@@ -205,39 +205,39 @@ Public Class CEquityComparer
         Try
             
             Select Case nField
-                Case enuPortSimCompareField.ecfNone
+                Case enuPortSimCompareField.enuNone
                     PortSimCompareFieldToString = ""
-                Case enuPortSimCompareField.ecfADV_
+                Case enuPortSimCompareField.enuAdvisor
                     PortSimCompareFieldToString = TL("Advisor")
-                Case enuPortSimCompareField.ecfBTAPR_
+                Case enuPortSimCompareField.enuBTAPR
                     PortSimCompareFieldToString = TL("BT APR")
-                Case enuPortSimCompareField.ecfBTAvgProfitPerTrade_
+                Case enuPortSimCompareField.enuBTAvgProfitPerTrade
                     PortSimCompareFieldToString = TL("BT Avg Profit/Trade")
-                Case enuPortSimCompareField.ecfBTHitrate_
+                Case enuPortSimCompareField.enuBTHR
                     PortSimCompareFieldToString = TL("BT Hitrate")
-                Case enuPortSimCompareField.ecfBTNetProfit_
+                Case enuPortSimCompareField.enuBTNetProfit
                     PortSimCompareFieldToString = TL("BT Net Profit")
-                Case enuPortSimCompareField.ecfBTNumLongs_
+                Case enuPortSimCompareField.enuBTNumLongs
                     PortSimCompareFieldToString = TL("BT Num Longs")
-                Case enuPortSimCompareField.ecfBTNumProfitableLongs_
+                Case enuPortSimCompareField.enuBTNumProfitableLongs
                     PortSimCompareFieldToString = TL("BT Num Profitable Longs")
-                Case enuPortSimCompareField.ecfBTNumProfitableShorts_
+                Case enuPortSimCompareField.enuBTNumProfitableShorts
                     PortSimCompareFieldToString = TL("BT Num Profitable Shorts")
-                Case enuPortSimCompareField.ecfBTNumProfitableTrades_
+                Case enuPortSimCompareField.enuBTNumProfitableTrades
                     PortSimCompareFieldToString = TL("BT Num Profitable Trades")
-                Case enuPortSimCompareField.ecfBTNumShorts_
+                Case enuPortSimCompareField.enuBTNumShorts
                     PortSimCompareFieldToString = TL("BT Num Shorts")
-                Case enuPortSimCompareField.ecfBTNumTrades_
+                Case enuPortSimCompareField.enuBTNumTrades
                     PortSimCompareFieldToString = TL("BT Num Trades")
-                Case enuPortSimCompareField.ecfBTTotalTimeInMkt_
+                Case enuPortSimCompareField.enuBTNumDaysInTrade
                     PortSimCompareFieldToString = TL("BT Total Days in Trade")
-                Case enuPortSimCompareField.ecfExchange_
+                Case enuPortSimCompareField.enuExchange
                     PortSimCompareFieldToString = TL("Exchange")
-                Case enuPortSimCompareField.ecfSignalDirection_
+                Case enuPortSimCompareField.enuLongShort
                     PortSimCompareFieldToString = TL("Signal Direction")
-                Case enuPortSimCompareField.ecfStrategy_
+                Case enuPortSimCompareField.enuStrategy
                     PortSimCompareFieldToString = TL("Strategy")
-                Case enuPortSimCompareField.ecfSymbol_
+                Case enuPortSimCompareField.enuSymbol
                     PortSimCompareFieldToString = TL("Symbol")
                 Case Else
                     PortSimCompareFieldToString = "?"
@@ -263,7 +263,7 @@ Public Class CEquityComparer
             Dim i As enuPortSimCompareField
             ' Only enum values numerically from ecfNone up to ecfStrategy_ are tried, so a field
             ' meant to round-trip must lie in that range.
-            For i = enuPortSimCompareField.ecfNone To enuPortSimCompareField.ecfStrategy_
+            For i = enuPortSimCompareField.enuNone To enuPortSimCompareField.enuStrategy
                 If _
                     StrComp(sField, PortSimCompareFieldToString(i), CompareMethod.Text) = 0 Then
                     StringToPortSimCompareField = i
@@ -271,7 +271,7 @@ Public Class CEquityComparer
                 End If
             Next i
             'return a safe value
-            StringToPortSimCompareField = enuPortSimCompareField.ecfNone
+            StringToPortSimCompareField = enuPortSimCompareField.enuNone
             
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
             

@@ -59,7 +59,7 @@ Public Class CGARulesReport
             Call oReport.SetParameterValue("RULE_NUMBER", mnRuleNumber)
 
             'show or print the report
-            Call CCrystalUtils.ShowReport(oReport, enuReportTypes.rptGARuleSummary, sTitle, Nothing, bPrint, True)
+            Call CCrystalUtils.ShowReport(oReport, enuReportTypes.enuGARuleSummary, sTitle, Nothing, bPrint, True)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
             'unhandled native exception has occured, log extended information

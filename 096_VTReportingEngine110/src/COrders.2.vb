@@ -45,6 +45,18 @@ Partial Public Class COrders
     ''' </summary>
     Private maoOrderData() As COrderData
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    ''' <summary>
+    ''' The results database its order tables live in (see SetResultsDatabase).
+    ''' </summary>
+    Public Sub New(ByVal oDBResults As DAO.Database)
+        MyBase.New()
+        SetResultsDatabase(oDBResults)
+    End Sub
+
     ''' <summary>
     ''' Must run before any other member. The symbol and condition managers created here serve
     ''' every table query and the reading and writing of OrderData.
@@ -984,7 +996,7 @@ Partial Public Class COrders
             oTableDef = DAOCreateTable(goGlobals.gdbProfile, sTableName)
             ' Text columns hold at most 16 characters. Country and ExchangeName default to US,
             ' and Type defaults to 0.
-            CreateDBFieldText(oTableDef, "Symbol", 16, True)
+            CreateDBFieldText(oTableDef, "Symbol", 16, True, "")
             CreateDBFieldText(oTableDef, "Country", 16, True, "US")
             CreateDBFieldText(oTableDef, "ExchangeName", 16, True, "US")
             CreateDBField(oTableDef, "Type", DAO.DataTypeEnum.dbInteger, True, "0")
@@ -1044,7 +1056,7 @@ Partial Public Class COrders
         DAOCreateLinkedTable(moDBResults, "DynamicScanSymbols", "DynamicScanSymbols", goGlobals.gdbProfile.Name)
 
         oTableDef = DAOCreateTable(moDBResults, sTableName)
-        CreateDBFieldText(oTableDef, "Symbol", 16, True)
+        CreateDBFieldText(oTableDef, "Symbol", 16, True, "")
         CreateDBFieldText(oTableDef, "Country", 16, True, "US")
         CreateDBFieldText(oTableDef, "ExchangeName", 16, True, "US")
         CreateDBField(oTableDef, "Type", DAO.DataTypeEnum.dbInteger, True, "0")
@@ -1111,20 +1123,20 @@ Partial Public Class COrders
             End If
 
             Select Case nWhatList
-                Case enuScanList.nFocusList
+                Case enuScanList.enuScanListFocusList
                     sListID = "1"
 
-                Case enuScanList.nActiveList, enuScanList.nScanList
+                Case enuScanList.enuScanListCurrent, enuScanList.enuScanListMySymbols
                     sListID = oProfileIni.LoadString("OmniScans", "ActiveList", "0")
 
                 ' nCurrentScan keeps the sListID passed in.
-                Case enuScanList.nCurrentScan
+                Case enuScanList.enuScanListSpecific
 
-                Case enuScanList.nCurrentSelection
+                Case enuScanList.enuScanListAll
 
             End Select
 
-            If nWhatList = enuScanList.nCurrentSelection Then
+            If nWhatList = enuScanList.enuScanListAll Then
                 bStaticList = True
 
                 sFilter = ""
@@ -1211,7 +1223,7 @@ Partial Public Class COrders
                 Exit Sub
             End If
 
-            Dim oTradePeriodBackTest As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(enuPeriodicity.nPeriodicityDaily, 1)
+            Dim oTradePeriodBackTest As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1)
 
             Using oProgressForm As New frmProgress()
                 oProgressForm.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
@@ -3099,7 +3111,7 @@ ExitProc:
             Return Nothing
         End If
 
-        If nOrderType = enuTradeTypes.nTradeTypeAll Then
+        If nOrderType = enuTradeTypes.enuBoth Then
             Return aoOrderData
         End If
 
@@ -3115,7 +3127,7 @@ ExitProc:
                 nOrderIndex = 0
 
                 For Each oOrderRecord In aoOrders
-                    If oOrderRecord.IsLong() = (nOrderType = enuTradeTypes.nTradeTypeLong) Then
+                    If oOrderRecord.IsLong() = (nOrderType = enuTradeTypes.enuLongs) Then
                         aoOrderData(i).aoOrders(nOrderIndex) = oOrderRecord
                         nOrderIndex += 1
                     End If
@@ -3369,7 +3381,7 @@ ExitProc:
                     End If
                     ' Futures entries take the factor stored on the trade plan entry itself,
                     ' not the factor chosen just above.
-                    If nSymbolType = enuSymbolType.nSymbolTypeFutures Then
+                    If nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
                         dblLegProfit = -.fQuantity * .fPrice * .dPriceFactor
                     Else
                         dblLegProfit = -.fQuantity * .fPrice * dPriceFactor
@@ -3384,7 +3396,7 @@ ExitProc:
 
             ' The currency check looks only at the first entry's symbol type and symbol. For
             ' indicator 1 or 3 against USD, the whole sum is divided by the rate.
-            If aoOrderTradePlan(0).nSymbolType = enuSymbolType.nSymbolTypeForex Then
+            If aoOrderTradePlan(0).nSymbolType = enuSymbolType.enuSymbolTypeForex Then
                 nGlobalCurrencyIndicator = ForexGlobalCurrencyIndicator(aoOrderTradePlan(0).sSymbol, "USD")
                 If nGlobalCurrencyIndicator = 1 OrElse nGlobalCurrencyIndicator = 3 Then
                     dblCalculatedProfit = (dblCalculatedProfit) / dExchangeRate

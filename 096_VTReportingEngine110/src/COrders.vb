@@ -52,6 +52,30 @@ Public Class COrderData
             Next i
         End If
     End Sub
+
+    ''' <summary>
+    ''' Writes what FromBinary reads, in the same order.
+    ''' </summary>
+    Friend Sub ToBinary(ByVal oBin As IO.BinaryWriter, ByVal oConditionMgr As CConditionManager)
+        Call tBTStats.ToBinaryBTOnly(oBin)
+        oBin.Write(sSymbol)
+        oBin.Write(sCountry)
+        oBin.Write(sExchange)
+        oBin.Write(CShort(nSymbolType))
+        oBin.Write(CShort(nCurrencyIndicator))
+        oBin.Write(dPriceFactor)
+        oBin.Write(nBTLength)
+        oBin.Write(nFTLength)
+        oBin.Write(nNumBarsPerYear)
+        If aoOrders Is Nothing Then
+            oBin.Write(0)
+        Else
+            oBin.Write(aoOrders.Length)
+            For Each oOrder As COrderRecord In aoOrders
+                Call oOrder.ToBinary(oBin, oConditionMgr)
+            Next oOrder
+        End If
+    End Sub
   
     ''' <summary>
     ''' Copies every order record through COrderRecord.Clone. An empty aoOrders becomes Nothing in
@@ -265,9 +289,9 @@ Friend Class COrderRecord
         'Use profit module to calculate percent net profit
         Dim oProfitData As CProfitData = New CProfitData
         If IsLong Then
-            sox = modSignals.enuSigSign.sigNeutralToLong
+            sox = modSignals.enuSigSign.enuLong
         Else
-            sox = modSignals.enuSigSign.sigNeutralToShort
+            sox = modSignals.enuSigSign.enuShort
         End If
         
         oProfitData.SymbolType = oOrderData.nSymbolType

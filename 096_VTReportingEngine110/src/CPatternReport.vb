@@ -35,7 +35,7 @@ Public Class CPatternReport
             oReport.SetParameterValue("REPORT_TITLE", sTitle)
 
             ' view the report in the Crystal Report Viewer.
-            CCrystalUtils.ShowReport(oReport, ZenveLor.enuReportTypes.PatternsReport, sTitle, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, ZenveLor.enuReportTypes.enuPatternReport, sTitle, Nothing, bPrint, True)
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

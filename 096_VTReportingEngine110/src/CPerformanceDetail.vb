@@ -30,6 +30,11 @@ Public Class CPerformanceDetail
 
     Private moStats As DataSet
 
+    Public Sub New(ByVal oDBResults As Database)
+        MyBase.New()
+        SetResultsDatabase(oDBResults)
+    End Sub
+
     ''' <summary>
     ''' Must be called before Initialize, which builds COrders from this database.
     ''' </summary>
@@ -90,7 +95,7 @@ Public Class CPerformanceDetail
 
             ' if there are no orders in the backtest or forwardtest.. 
             ' then there is not much point
-            If moOrders.NumOrders(ZenveLor.enuTradeTypes.All) <= 0 Then Exit Function
+            If moOrders.NumOrders(ZenveLor.enuTradeTypes.enuBoth) <= 0 Then Exit Function
 
             ' Created only when orders exist. Otherwise moStats stays Nothing, and GenerateReport
             ' then quietly does nothing.
@@ -112,7 +117,7 @@ Public Class CPerformanceDetail
 
             ' Every type other than PerformanceDetail opens the per-symbol dialog, and bPrint is
             ' not used on that path.
-            If nReportType = ZenveLor.enuReportTypes.PerformanceDetail Then
+            If nReportType = ZenveLor.enuReportTypes.enuStrategyPerformanceDetail Then
                 Call GenerateStrategyDetail(bPrint)
             Else
                 Call GenerateSymbolDetail()
@@ -156,14 +161,14 @@ Public Class CPerformanceDetail
         Next
 
         ' backtested.
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.Longs, True, sSymbol)
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.Shorts, True, sSymbol)
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.All, True, sSymbol)
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.enuLongs, True, sSymbol)
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.enuShorts, True, sSymbol)
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.enuBoth, True, sSymbol)
 
         ' forwardtested.
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.Longs, False, sSymbol)
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.Shorts, False, sSymbol)
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.All, False, sSymbol)
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.enuLongs, False, sSymbol)
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.enuShorts, False, sSymbol)
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.enuBoth, False, sSymbol)
 
         CCrystalUtils.SetDataSources(oRpt, moStats)
         oRpt.SetParameterValue("REPORT_TITLE", CPerformanceDetail.REPORT_TITLE)
@@ -203,7 +208,7 @@ Public Class CPerformanceDetail
         oReport.SetParameterValue("SYMBOL", "ALL SYMBOLS")
 
         ' view the report in the Crystal Report Viewer.
-        CCrystalUtils.ShowReport(oReport, ZenveLor.enuReportTypes.StrategyDetail, REPORT_TITLE, Nothing, bPrint, True)
+        CCrystalUtils.ShowReport(oReport, ZenveLor.enuReportTypes.enuStrategyPerformanceDetail, REPORT_TITLE, Nothing, bPrint, True)
     End Sub
 
     ''' <summary>
@@ -212,13 +217,13 @@ Public Class CPerformanceDetail
     ''' </summary>
     Private Sub SetupStrategyDetails()
 
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.Longs, True, "")
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.Shorts, True, "")
-        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.All, True, "")
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.enuLongs, True, "")
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.enuShorts, True, "")
+        Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.enuBoth, True, "")
 
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.Longs, False, "")
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.Shorts, False, "")
-        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.All, False, "")
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.enuLongs, False, "")
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.enuShorts, False, "")
+        Call AddStatsRow(moStats.Tables("FT_Perf_Detail_Both"), ZenveLor.enuTradeTypes.enuBoth, False, "")
     End Sub
 
     ''' <summary>

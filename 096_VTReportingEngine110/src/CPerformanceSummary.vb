@@ -41,6 +41,11 @@ Public Class CPerformanceSummary
 
     Private moStats As DataSet
 
+    Public Sub New(ByVal oDBResults As Database)
+        MyBase.New()
+        SetResultsDatabase(oDBResults)
+    End Sub
+
     Public Sub SetResultsDatabase(ByVal oDBResults As Database)
         Const sPROC As String = "SetResultsDatabase"
         Dim sHandlerMsg As String = String.Empty
@@ -104,7 +109,7 @@ Public Class CPerformanceSummary
                 oTempOrders.LoadOrders(mnPeriodicity, mnCompression)
                 ' The flag stays True only while every strategy so far has zero orders. Example:
                 ' counts 0, 0, 3 leave it False.
-                bOrdersAvailable = bOrdersAvailable And oTempOrders.NumOrders(enuTradeTypes.Both) <= 0
+                bOrdersAvailable = bOrdersAvailable And oTempOrders.NumOrders(enuTradeTypes.enuBoth) <= 0
             Next nPos
             oTempOrders.Dispose()
 
@@ -142,7 +147,7 @@ Public Class CPerformanceSummary
             ' uninitialized instance.
             If moStats Is Nothing Then Exit Sub
             ' Every report type other than Strategy, including Both, goes to the per-symbol form.
-            If nReportType = enuReportTypes.Strategy Then
+            If nReportType = enuReportTypes.enuStrategyPerformanceSummary Then
                 Call GenerateStrategySummary(bPrint)
             Else
                 Call GenerateSymbolSummary()
@@ -212,7 +217,7 @@ Public Class CPerformanceSummary
         oReport.SetParameterValue("SYMBOL", "ALL SYMBOLS")
         oReport.SetParameterValue("REPORT_ON", "Strategy")
 
-        Call ShowReport(oReport, enuReportTypes.Both, REPORT_TITLE, Nothing, bPrint, True)
+        Call ShowReport(oReport, enuReportTypes.enuStrategyPerformanceSummary, REPORT_TITLE, Nothing, bPrint, True)
 
     End Sub
 
@@ -240,9 +245,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
         'Setup both sides
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, "All Strategies")
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.Longs, "All Strategies")
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.Shorts, "All Strategies")
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, "All Strategies")
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, "All Strategies")
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, "All Strategies")
 
         'Setup each of the individual strategies 
         Dim nPos As Integer
@@ -253,9 +258,9 @@ Public Class CPerformanceSummary
             ' would use the previous strategy's orders.
             oOrders.Initialize(sStrategy, mtSettings, goProfileIni.LoadData("OmniScans", "ActiveList", String.Empty))
             oOrders.LoadOrders(mnPeriodicity, mnCompression)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, sStrategy)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.Longs, sStrategy)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.Shorts, sStrategy)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, sStrategy)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, sStrategy)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, sStrategy)
         Next nPos
 
         'Setup performance of the best strategy
@@ -263,9 +268,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
         'Setup both sides
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.Both, msBestStrategy)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.Longs, msBestStrategy)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.Shorts, msBestStrategy)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.enuBoth, msBestStrategy)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.enuLongs, msBestStrategy)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.enuShorts, msBestStrategy)
 
         oOrders.Dispose()
 
@@ -279,9 +284,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
         'Setup both sides
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, "All Strategies", sSymbol, True)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.Longs, "All Strategies", sSymbol, True)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.Shorts, "All Strategies", sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, "All Strategies", sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, "All Strategies", sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, "All Strategies", sSymbol, True)
 
         'Setup each of the individual strategies 
         Dim nPos As Integer
@@ -290,9 +295,9 @@ Public Class CPerformanceSummary
             sStrategy = masStrategyNames(nPos)
             oOrders.Initialize(sStrategy, mtSettings, goProfileIni.LoadData("OmniScans", "ActiveList", String.Empty))
             oOrders.LoadOrders(mnPeriodicity, mnCompression)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, sStrategy, sSymbol, True)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.Longs, sStrategy, sSymbol, True)
-            Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.Shorts, sStrategy, sSymbol, True)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, sStrategy, sSymbol, True)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, sStrategy, sSymbol, True)
+            Call SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, sStrategy, sSymbol, True)
         Next nPos
 
         'Setup performance of the best strategy
@@ -300,9 +305,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
         'Setup both sides
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.Both, msBestStrategy, sSymbol, True)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.Longs, msBestStrategy, sSymbol, True)
-        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.Shorts, msBestStrategy, sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.enuBoth, msBestStrategy, sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.enuLongs, msBestStrategy, sSymbol, True)
+        Call SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.enuShorts, msBestStrategy, sSymbol, True)
 
         oOrders.Dispose()
 

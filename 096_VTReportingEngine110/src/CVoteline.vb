@@ -8,9 +8,7 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Renders the Voteline reports using Crystal Reports.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass("30248534-5E07-4095-809F-B533F418BFA2", "E6FCD922-F67E-45FC-9F4B-1C3F49E8C08F")> _
-<Guid("30248534-5E07-4095-809F-B533F418BFA2")> _
 Public Class CVoteline
 
 #Region "Field and Member Variable declarations"
@@ -31,9 +29,9 @@ Public Class CVoteline
 
         Try
             Select Case nReportType
-                Case ZenveLor.enuReportTypes.VotelineReport
+                Case ZenveLor.enuReportTypes.enuVoteLineReport
                     GenerateReport = GenerateVotelineReport(bPrint)
-                Case ZenveLor.enuReportTypes.VotelineSummary
+                Case ZenveLor.enuReportTypes.enuVoteLineSummary
                     GenerateReport = GenerateVotelineSummary(bPrint)
                 Case Else
                     GenerateReport = False
@@ -52,7 +50,7 @@ Public Class CVoteline
         ' msDBPath. "Admin" with an empty password is the Access default account.
         ApplyConnectionInfo(oRpt, "Admin", "", msDBPath)
 
-        ShowReport(oRpt, ZenveLor.enuReportTypes.VotelineReport, TITLE_VOTELINE_REPORT, _
+        ShowReport(oRpt, ZenveLor.enuReportTypes.enuVoteLineReport, TITLE_VOTELINE_REPORT, _
                    Nothing, bPrint, True)
     End Function
 
@@ -63,7 +61,7 @@ Public Class CVoteline
         Dim oRpt As New CReportVoteline
         ApplyConnectionInfo(oRpt, "Admin", "", msDBPath)
 
-        ShowReport(oRpt, ZenveLor.enuReportTypes.VotelineSummary, TITLE_VOTELINE_SUMMARY, _
+        ShowReport(oRpt, ZenveLor.enuReportTypes.enuVoteLineSummary, TITLE_VOTELINE_SUMMARY, _
                    Nothing, bPrint, True)
     End Function
 

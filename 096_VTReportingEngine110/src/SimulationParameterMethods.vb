@@ -42,7 +42,7 @@ Public Class CSimulationFixedDollarAmount
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -79,7 +79,7 @@ Public Class CSimulationPercentOfEquity
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -126,7 +126,7 @@ Public Class CSimulationNNPercentOfEquity
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -158,7 +158,7 @@ Public Class CSimulationOptimalF
 
             ' Only ABS investment mode applies the percent cap and the already-invested limit.
             ' Other modes return dPosSize unchanged.
-            If oParameters.nAllocationMode = ZenveLor.enuAllocationMode.ABSInvestment Then
+            If oParameters.nAllocationMode = ZenveLor.enuAllocationMode.enuDefineBuyingPower Then
                 If oParameters.bMaxPercent = True Then
                     dMaxPosition = dPosSize * (oParameters.fMaxPercent / 100)
                 Else
@@ -194,7 +194,7 @@ Public Class CSimulationOptimalF
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -240,7 +240,7 @@ Public Class CSimulationFixedTradeSize
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Contracts
+                PositionUnit = ZenveLor.enuPositionUnit.enuShares
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -284,7 +284,7 @@ Public Class CSimulationNNTradeSize
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Contracts
+                PositionUnit = ZenveLor.enuPositionUnit.enuShares
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -343,7 +343,7 @@ Public Class CSimulationKelly
                 ' Floors the size at the margin, which also lifts a zero or negative Kelly value.
                 If dMaxPosition < dMargin Then dMaxPosition = dMargin
 
-                If oParameters.nAllocationMode = ZenveLor.enuAllocationMode.ABSInvestment Then
+                If oParameters.nAllocationMode = ZenveLor.enuAllocationMode.enuDefineBuyingPower Then
                     ' A size equal to the margin skips both caps below.
                     If dMaxPosition > dMargin Then
                         If oParameters.bMaxPercent = True Then
@@ -384,7 +384,7 @@ Public Class CSimulationKelly
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -456,7 +456,7 @@ Done:
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Dollar
+                PositionUnit = ZenveLor.enuPositionUnit.enuDollars
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try
@@ -549,7 +549,7 @@ Done:
             Dim sNativeError As String = String.Empty
 
             Try
-                PositionUnit = ZenveLor.enuPositionUnit.Contracts
+                PositionUnit = ZenveLor.enuPositionUnit.enuShares
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, False)
             End Try

@@ -183,7 +183,7 @@ Friend Class frmReport
         mnReportType = nReportType
         Me.crvReport.ReportSource = oReport
         ' Drill-down is turned off for the strategy summary and simulation reports only.
-        Me.crvReport.EnableDrillDown = ((mnReportType <> ZenveLor.enuReportTypes.SP_Summary_CORRECT) And (mnReportType <> ZenveLor.enuReportTypes.SP_Simulation_CORRECT))
+        Me.crvReport.EnableDrillDown = ((mnReportType <> ZenveLor.enuReportTypes.enuStrategyPerformanceSummary) And (mnReportType <> ZenveLor.enuReportTypes.enuStrategyPortfolioSimulation))
     End Sub
 #End Region
 
@@ -194,47 +194,47 @@ Friend Class frmReport
     ''' </summary>
     Private Shared Function TranslateReportType(ByVal nReportType As ZenveLor.enuReportTypes) As String
         Select Case nReportType
-            Case ZenveLor.enuReportTypes.GA_Rule_Summary
+            Case ZenveLor.enuReportTypes.enuGARuleSummary
                 Return "GARuleSummary"
-            Case ZenveLor.enuReportTypes.SP_Summary_CORRECT
+            Case ZenveLor.enuReportTypes.enuStrategyPerformanceSummary
                 Return "StrategyPerformanceSummary"
-            Case ZenveLor.enuReportTypes.SP_Detail_CORRECT
+            Case ZenveLor.enuReportTypes.enuStrategyPerformanceDetail
                 Return "StrategyPerformanceDetail"
-            Case ZenveLor.enuReportTypes.SP_Simulation_CORRECT
+            Case ZenveLor.enuReportTypes.enuStrategyPortfolioSimulation
                 Return "StrategyPortfolioSimulation"
-            Case ZenveLor.enuReportTypes.SYMP_Summary
+            Case ZenveLor.enuReportTypes.enuSymbolPerformanceSummary
                 Return "SymbolPerformanceSummary"
-            Case ZenveLor.enuReportTypes.SYMP_Detail
+            Case ZenveLor.enuReportTypes.enuSymbolPerformanceDetail
                 Return "SymbolPerformanceDetail"
-            Case ZenveLor.enuReportTypes.SYMP_Simulation
+            Case ZenveLor.enuReportTypes.enuSymbolPortfolioSimulation
                 Return "SymbolPortfolioSimulation"
-            Case ZenveLor.enuReportTypes.SystemPerformance
+            Case ZenveLor.enuReportTypes.enuSystemsPerformance
                 Return "SystemsPerformance"
-            Case ZenveLor.enuReportTypes.SystemSummary
+            Case ZenveLor.enuReportTypes.enuSystemsSummary
                 Return "SystemsSummary"
-            Case ZenveLor.enuReportTypes.VoteLineDetail
+            Case ZenveLor.enuReportTypes.enuVoteLineReport
                 Return "VoteLineReport"
-            Case ZenveLor.enuReportTypes.VoteLineSummary
+            Case ZenveLor.enuReportTypes.enuVoteLineSummary
                 Return "VoteLineSummary"
-            Case ZenveLor.enuReportTypes.Portfolio_Account_Summary
+            Case ZenveLor.enuReportTypes.enuPortfolioAccountSummary
                 Return "PortfolioAccountSummary"
-            Case ZenveLor.enuReportTypes.Portfolio_Orders_Pending
+            Case ZenveLor.enuReportTypes.enuPortfolioOrdersPending
                 Return "PortfolioOrdersPending"
-            Case ZenveLor.enuReportTypes.Portfolio_Open_Positions
+            Case ZenveLor.enuReportTypes.enuPortfolioOpenPositions
                 Return "PortfolioOpenPositions"
-            Case ZenveLor.enuReportTypes.Portfolio_Closed_Positions
+            Case ZenveLor.enuReportTypes.enuPortfolioClosedPositions
                 Return "PortfolioClosedPositions"
-            Case ZenveLor.enuReportTypes.Portfolio_Closing_Transactions
+            Case ZenveLor.enuReportTypes.enuPortfolioTransactionHistory
                 Return "PortfolioClosedPositions"
-            Case ZenveLor.enuReportTypes.Portfolio_Schedule_D
+            Case ZenveLor.enuReportTypes.enuPortfolioScheduleD
                 Return "PortfolioScheduleD"
-            Case ZenveLor.enuReportTypes.Equity_Trades_Report
+            Case ZenveLor.enuReportTypes.enuTradeReport
                 Return "Equity Trade Report"
-            Case ZenveLor.enuReportTypes.Equity_Trades_Statistics_Report
+            Case ZenveLor.enuReportTypes.enuTradesStatsReport
                 Return "Equity Trades Statistics Report"
-            Case ZenveLor.enuReportTypes.Consensus_Report
+            Case ZenveLor.enuReportTypes.enuConsensusReport
                 Return "Consensus Report"
-            Case ZenveLor.enuReportTypes.Pattern_Report
+            Case ZenveLor.enuReportTypes.enuPatternReport
                 Return "Pattern Report"
             Case Else
                 Return "UnknownReport"
@@ -258,7 +258,7 @@ Friend Class frmReport
 
             oReport = CType(crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
             'Equity trades are sorted by TradeID when EntryDate is selected in the sort list
-            If mnReportType = ZenveLor.enuReportTypes.Equity_Trades_Report AndAlso sSortField = "EntryDate" Then
+            If mnReportType = ZenveLor.enuReportTypes.enuTradeReport AndAlso sSortField = "EntryDate" Then
                 sSortField = "TradeID"
             End If
             ' Only the first sort field is replaced. The report must already have one, and the

@@ -94,17 +94,17 @@ Public Class frmReportSetup
 
             Select Case nReportId
                 Case REPORT_STRATEGY_PERFORMANCE_SUMMARY    'Performance Summary report
-                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuAllStrategies)
+                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuStrategyPerformanceSummary)
                 Case REPORT_STRATEGY_PERFORMANCE_DETAILED   'Performance Detail report
-                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuStrategy1)
+                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuStrategyPerformanceDetail)
                 Case REPORT_SYMBOL_PERFORMANCE_DETAILED
-                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuAllSymbols2)
+                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuSymbolPerformanceDetail)
                 Case REPORT_SYMBOL_PERFORMANCE_SUMMARY
-                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuAllSymbols)
+                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuSymbolPerformanceSummary)
                 Case REPORT_SYMBOL_VOTELINE_LONG
-                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuSymbolVoteLinesAndSignalsFile)
+                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuVoteLineReport)
                 Case REPORT_SYMBOL_VOTELINE_SHORT
-                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuSymbolVoteLinesFile)
+                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuVoteLineSummary)
             End Select
             goMouse.Done()
 
@@ -138,17 +138,17 @@ Public Class frmReportSetup
 
             Select Case nReportId
                 Case REPORT_STRATEGY_PERFORMANCE_SUMMARY    'Performance Summary report
-                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuAllStrategies)
+                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuStrategyPerformanceSummary)
                 Case REPORT_STRATEGY_PERFORMANCE_DETAILED   'Performance Detail report
-                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuStrategy1)
+                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuStrategyPerformanceDetail)
                 Case REPORT_SYMBOL_PERFORMANCE_DETAILED
-                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuAllSymbols2)
+                    DoPerformanceDetailedReport(bPrint, ZenveLor.enuReportTypes.enuSymbolPerformanceDetail)
                 Case REPORT_SYMBOL_PERFORMANCE_SUMMARY
-                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuAllSymbols)  'Performance Summary report
+                    DoPerformanceSummaryReport(bPrint, ZenveLor.enuReportTypes.enuSymbolPerformanceSummary)  'Performance Summary report
                 Case REPORT_SYMBOL_VOTELINE_LONG
-                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuSymbolVoteLinesAndSignalsFile)
+                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuVoteLineReport)
                 Case REPORT_SYMBOL_VOTELINE_SHORT
-                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuSymbolVoteLinesFile) 'vote line summary report
+                    DoSymbolVoteLineReport(bPrint, ZenveLor.enuReportTypes.enuVoteLineSummary) 'vote line summary report
             End Select
             goMouse.Done()
 
@@ -267,7 +267,7 @@ Public Class frmReportSetup
 
             ' The time frames are added before Init, so Init works on a filled control.
             ctlCmbPC.AddALLPCs(colTimeFrames)
-            ctlCmbPC.Init(ZenveLor.enuPeriodicity.enuInvalid, -1)
+            ctlCmbPC.Init(ZenveLor.enuPeriodicity.enuPeriodInvalid, -1)
 
             ' The symbol list is filled from the first strategy, the one just selected in
             ' cmbStrategy.
@@ -325,7 +325,7 @@ Public Class frmReportSetup
         Else
             ' The strategy-tab summary covers all strategies, so its message says so. Other report
             ' types name only the selected strategy.
-            If (nReportType = ZenveLor.enuReportTypes.enuAllStrategies) Then
+            If (nReportType = ZenveLor.enuReportTypes.enuStrategyPerformanceSummary) Then
                 sError = TL("There are no orders for all enabled strategies, please run the To Do List.")
             Else
                 sError = TL("There are no orders for current selected strategy, please run the To Do List.")

@@ -123,9 +123,9 @@ Friend Class frmSymbolReport
                 ' Each case uses the object stored by the Initialize overload that set
                 ' mnReportType. The other report objects stay Nothing.
                 Select Case mnReportType
-                    Case ZenveLor.enuReportTypes.PerfDetail
+                    Case ZenveLor.enuReportTypes.enuSymbolPerformanceDetail
                         crvReport.ReportSource = moPerfDetail.GetSymbolReport(sCurrentSymbol)
-                    Case ZenveLor.enuReportTypes.PerfSummary
+                    Case ZenveLor.enuReportTypes.enuSymbolPerformanceSummary
                         crvReport.ReportSource = moPerfSummary.GetSymbolReport(sCurrentSymbol)
                 End Select
 
@@ -149,14 +149,14 @@ Friend Class frmSymbolReport
     Public Sub Initialize(ByVal oPerfDetail As CPerformanceDetail, ByVal asSymbols() As String)
         Text = TL("Symbol Performance Detail Viewer")
         moPerfDetail = oPerfDetail
-        mnReportType = ZenveLor.enuReportTypes.PerfDetail
+        mnReportType = ZenveLor.enuReportTypes.enuSymbolPerformanceDetail
         lstSymbols.DataSource = asSymbols
     End Sub
 
     Public Sub Initialize(ByVal oPerfSummary As CPerformanceSummary, ByVal asSymbols() As String)
         Text = TL("Symbol Performance Summary Viewer")
         moPerfSummary = oPerfSummary
-        mnReportType = ZenveLor.enuReportTypes.PerfSummary
+        mnReportType = ZenveLor.enuReportTypes.enuSymbolPerformanceSummary
         ' Drill-down is off for summary reports. The detail overload leaves the viewer's default.
         crvReport.EnableDrillDown = False
         lstSymbols.DataSource = asSymbols
@@ -165,7 +165,7 @@ Friend Class frmSymbolReport
     Public Sub Initialize(ByVal oEquity As CEquity, ByVal asSymbols() As String)
         Text = TL("Symbol Performance Summary Viewer")
         moEquity = oEquity
-        mnReportType = ZenveLor.enuReportTypes.EquityReport
+        mnReportType = ZenveLor.enuReportTypes.enuSymbolPortfolioSimulation
         crvReport.EnableDrillDown = False
         lstSymbols.DataSource = asSymbols
     End Sub

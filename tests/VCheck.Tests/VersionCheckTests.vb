@@ -10,6 +10,7 @@ Imports Xunit
 ''' a product that the App Paths key names, and the program files to compare.
 ''' </summary>
 Public Class VersionCheckTests
+    Implements IDisposable
 
     Private ReadOnly msDir As String
     Private ReadOnly msProduct As String
@@ -32,6 +33,14 @@ Public Class VersionCheckTests
             oKey.SetValue("Path", msDir)
         End Using
         VelnoMex.modAppUtils.AppPath = msDir
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & msProduct, False)
+        Try
+            Directory.Delete(msDir, True)
+        Catch ex As IOException
+        End Try
     End Sub
 
     Private Function LoadedForm() As VCheck.frmMain
@@ -69,6 +78,10 @@ Public Class VersionCheckTests
     Public Sub UpdateIniTakesTheVersionsFound()
         Dim oForm As VCheck.frmMain = LoadedForm()
         Try
+            ' Ctrl+Shift+S shows the hidden Update INI button.
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oForm, New Object() {New KeyEventArgs(Keys.S Or Keys.Shift Or Keys.Control)})
+            Application.DoEvents()
+            Assert.True(oForm.cmdUpdateINI.Visible)
             oForm.cmdUpdateINI.PerformClick()
             Dim sIni As String = File.ReadAllText(Path.Combine(msDir, "Database", "vtcln.ini"))
             Assert.Contains(msProduct & "=0.0.0.0", sIni)
@@ -101,7 +114,39 @@ Public Class VersionCheckTests
         End Try
     End Sub
 
-    ''' <summary>Send posts the log, with the customer number, to the log server the product INI names.</summary>
+    ''' <summary>View Log opens the log in Notepad (here its stand-in, found in the current folder).</summary>
+    <Fact>
+    Public Sub ViewLogOpensTheLogInNotepad()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "notepad"), Path.Combine(msDir, "notepad"))
+        Dim sCurrent As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = msDir
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            oForm.cmdView.PerformClick()
+            Dim oViewer As Process = Nothing
+            For nTry As Integer = 1 To 50
+                oViewer = Process.GetProcesses().FirstOrDefault(Function(p) CommandLine(p).Contains("vtclnlog.txt"))
+                If oViewer IsNot Nothing Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.NotNull(oViewer)
+            Assert.Contains("notepad", CommandLine(oViewer))
+            oViewer.Kill()
+        Finally
+            oForm.Close()
+            Environment.CurrentDirectory = sCurrent
+        End Try
+    End Sub
+
+    Private Shared Function CommandLine(ByVal oProcess As Process) As String
+        Try
+            Return File.ReadAllText("/proc/" & oProcess.Id & "/cmdline").Replace(ChrW(0), " ")
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+
+    ''' <summary>Send posts the log, headed by the customer number, to the log server the product INI names.</summary>
     <Fact>
     Public Sub SendPostsTheLogToTheLogServer()
         Dim oListener As New HttpListener()
@@ -114,7 +159,8 @@ Public Class VersionCheckTests
                                       Dim oContext As HttpListenerContext = oListener.GetContext()
                                       sPath = oContext.Request.Url.AbsolutePath
                                       sBody = New StreamReader(oContext.Request.InputStream).ReadToEnd()
-                                      oContext.Response.StatusCode = 200
+                                      Dim abAnswer() As Byte = Text.Encoding.ASCII.GetBytes("OK")
+                                      oContext.Response.OutputStream.Write(abAnswer, 0, abAnswer.Length)
                                       oContext.Response.Close()
                                   End Sub)
         oServer.Start()
@@ -139,9 +185,8 @@ Public Class VersionCheckTests
             oForm.cmdSend.PerformClick()
             Assert.True(oServer.Join(20000))
             Assert.Equal("/bin_Logging/vchecklog.asp", sPath)
-            Dim sLog As String = WebUtility.UrlDecode(sBody)
-            Assert.StartsWith("LogFile=[CustNum:12345]", sLog)
-            Assert.Contains("Version Check Log for VelmeVik", sLog)
+            Assert.StartsWith("[CustNum:12345]", sBody)
+            Assert.Contains("Version Check Log for VelmeVik", sBody)
         Finally
             oForm.Close()
             oListener.Close()

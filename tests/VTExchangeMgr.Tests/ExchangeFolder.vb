@@ -52,8 +52,8 @@ Friend Module ExchangeFolder
     End Function
 
     ''' <summary>
-    ''' Runs each step on the window of its name once it shows (dialogs are modal: the test's own
-    ''' call blocks until they close).
+    ''' Runs each step (a window's name or title, then what to do with it) once that window shows:
+    ''' the dialogs are modal, so the test's own call returns when they close.
     ''' </summary>
     Friend Sub WhenShown(ByVal ParamArray aoSteps() As Object)
         Dim nStep As Integer = 0
@@ -62,9 +62,10 @@ Friend Module ExchangeFolder
                                     If nStep >= aoSteps.Length Then oTimer.Stop() : Exit Sub
                                     For Each oForm As Form In Application.OpenForms
                                         If oForm.Visible AndAlso (oForm.Name = CStr(aoSteps(nStep)) OrElse oForm.Text = CStr(aoSteps(nStep))) Then
-                                            Dim oAction As Action(Of Object) = aoSteps(nStep + 1)
+                                            Dim oAction As Object = aoSteps(nStep + 1)
                                             nStep += 2
-                                            oAction(oForm)
+                                            ' Posted, so that a dialog the step opens doesn't hold up the timer.
+                                            oForm.BeginInvoke(New Action(Sub() oAction.Invoke(oForm)))
                                             Exit For
                                         End If
                                     Next

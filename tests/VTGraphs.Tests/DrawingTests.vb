@@ -1,0 +1,222 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports VTGraphs110
+
+''' <summary>
+''' The chart drawing tools at work: each is created and placed on a chart picture with the mouse
+''' as the chart does it, drawn, saved and read back. The program folder is the built one, with
+''' the icon and texture the tools load. COTGraphsLib reports errors the library caught, as the
+''' voting engine's tests read it.
+''' </summary>
+Public Class DrawingTests
+    Implements IDisposable
+
+    Private ReadOnly moLib As New COTGraphsLib
+
+    Public Sub New()
+        VelnoMex.modAppUtils.AppPath = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(DrawingTests).Assembly.Location), "..", "..", "..", "..", "out"))
+        Dim sLog As String = Path.Combine(Path.GetTempPath(), "vtgraphs-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sLog)
+        moLib.InitError(sLog, "VTGraphs.log")
+        moLib.ResetError()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Assert.False(moLib.ErrorOccurred(), "the graphs library logged an error")
+    End Sub
+
+    ''' <summary>Bars 0 to 20 closing one point higher each bar from 10, high and low one away.</summary>
+    Private Shared Function RisingBars() As CMadeData
+        Return New CMadeData(Enumerable.Range(0, 21).Select(Function(i) New Single() {10 + i, 11 + i, 9 + i}).ToArray())
+    End Function
+
+    Private Shared Function NewChart(ByVal oDP As CMadeData, ByVal oGraph As CGraphBase) As CMadeChart
+        Dim oChart As New CMadeChart(20, 0, 40)
+        oGraph.GraphScale = 1
+        oGraph.Initialize(oChart, oChart, oDP)
+        oChart.AddGraph(oGraph, enuPCDChartZone.enuChartZonePricePlot)
+        Return oChart
+    End Function
+
+    ''' <summary>The lines drawn at the last paint, in prices and TBOs, handles left out.</summary>
+    Private Shared Function Drawn(ByVal oChart As CMadeChart) As Single()()
+        oChart.Lines.Clear()
+        oChart.Paint()
+        Return oChart.Lines.Where(Function(l) l.nFlags = 0).Select(Function(l) New Single() {
+            CSng(Math.Round(oChart.XDevToUser(l.fX1, 1), 2)), CSng(Math.Round(oChart.YDevToUser(l.fY1, 1), 2)),
+            CSng(Math.Round(oChart.XDevToUser(l.fX2, 1), 2)), CSng(Math.Round(oChart.YDevToUser(l.fY2, 1), 2))}).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TrendLineHasItsValueAtABarAndShowsOnTheChart()
+        Dim oLine As New CDrawTrendline
+        oLine.SetProperties(enuGraphProp.enuGraphType, enuGraphType.enuGraphTypeLine)
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oLine)
+
+        oChart.Place(oLine, 2, 10, 4, 12)
+        Dim afLine() As Single = Drawn(oChart).Single()
+
+        Assert.Equal(28.0!, afLine(1) + (20 - afLine(0)) * (afLine(3) - afLine(1)) / (afLine(2) - afLine(0)), 2)
+        Assert.Equal(Color.Blue.ToArgb(), oChart.Picture.GetPixel(CInt(oChart.XUserToDev(10, 1)), CInt(oChart.YUserToDev(18, 1))).ToArgb())
+        Assert.Equal(1, oChart.Changes)
+    End Sub
+
+    ''' <summary>
+    ''' A segment stops at its points, a ray and a line run on to the plot's edge (0 and 40 are its
+    ''' bottom and top), and a horizontal line runs from its first point to the right edge.
+    ''' </summary>
+    <Theory>
+    <InlineData(enuGraphType.enuGraphTypeSegment, 2, 10, 4, 12)>
+    <InlineData(enuGraphType.enuGraphTypeRay, 2, 10, 32, 40)>
+    <InlineData(enuGraphType.enuGraphTypeLine, -8, 0, 32, 40)>
+    <InlineData(enuGraphType.enuGraphTypeSupport, 2, 12, 20, 12)>
+    Public Sub EachKindOfTrendLineEndsWhereItShould(ByVal nType As enuGraphType, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single)
+        Dim oLine As New CDrawTrendline
+        oLine.SetProperties(enuGraphProp.enuGraphType, nType)
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oLine)
+
+        oChart.Place(oLine, 2, 10, 4, 12)
+
+        Assert.Equal(New Single() {fX1, fY1, fX2, fY2}, Drawn(oChart).Single())
+    End Sub
+
+    <Fact>
+    Public Sub FibonacciExtensionDrawsItsLevelsFromTheMove()
+        Dim oFib As New CDrawFibonacciExt
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oFib)
+
+        oChart.Place(oFib, 2, 10, 6, 20)
+        Dim aafLines()() As Single = Drawn(oChart)
+
+        ' Each level is the second point's price plus its ratio of the move: 20 + 0.618 * 10 and so on.
+        Assert.Equal(New Single() {26.18, 30, 36.18}, aafLines.Take(3).Select(Function(a) a(1)).ToArray())
+        Assert.Equal(New String() {"26.18", "61.8%", "30.00", "100%", "36.18", "161.8%"}, oChart.Texts.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub RegressionChannelFitsTheClosesAndBoundsTheFarthestBar()
+        ' Closes rise 2 a bar from 10; bar 2's high stands 3 above its close, the rest 1.
+        Dim oDP As New CMadeData(New Single() {10, 11, 9}, New Single() {12, 13, 11}, New Single() {14, 17, 13}, New Single() {16, 17, 15}, New Single() {18, 19, 17})
+        Dim oChannel As New CDrawRegressionChannel
+        Dim oChart As CMadeChart = NewChart(oDP, oChannel)
+
+        oChart.Place(oChannel, 0, 10, 4, 12)
+
+        Assert.Equal(New Single()() {New Single() {0, 10, 4, 18}, New Single() {0, 7, 4, 15}, New Single() {0, 13, 4, 21}}, Drawn(oChart))
+    End Sub
+
+    ''' <summary>
+    ''' Every drawing tool saves its settings and a new one built from them, as the chart rebuilds
+    ''' saved drawings, saves the same bytes back.
+    ''' </summary>
+    <Theory>
+    <InlineData(GetType(CDrawTrendline))>
+    <InlineData(GetType(CDrawAlert))>
+    <InlineData(GetType(CDrawArrow))>
+    <InlineData(GetType(CDrawCycleLines))>
+    <InlineData(GetType(CDrawEights))>
+    <InlineData(GetType(CDrawEllipse))>
+    <InlineData(GetType(CDrawFibonacciArc))>
+    <InlineData(GetType(CDrawFibonacciExt))>
+    <InlineData(GetType(CDrawFulcrum))>
+    <InlineData(GetType(CDrawGannFan))>
+    <InlineData(GetType(CDrawOutsideRange))>
+    <InlineData(GetType(CDrawParallelLines))>
+    <InlineData(GetType(CDrawPitchfork))>
+    <InlineData(GetType(CDrawRectangle))>
+    <InlineData(GetType(CDrawRegressionChannel))>
+    <InlineData(GetType(CDrawRewardRisk))>
+    <InlineData(GetType(CDrawSignal))>
+    <InlineData(GetType(CDrawSineWave))>
+    <InlineData(GetType(CDrawTarget))>
+    <InlineData(GetType(CDrawTironeLevels))>
+    <InlineData(GetType(CDrawVLine))>
+    Public Sub SettingsSavedAreReadBack(ByVal oType As Type)
+        Dim oDP As CMadeData = RisingBars()
+        Dim oGraph As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        Dim oChart As CMadeChart = NewChart(oDP, oGraph)
+        oChart.Place(oGraph, 2, 10, 6, 14)
+        oGraph.SetTag(7)
+        Dim abySaved() As Byte = oGraph.GetSettings()
+
+        Dim oCopy As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        oCopy.SetSettings(abySaved)
+        oCopy.GraphScale = 1
+        oCopy.Initialize(oChart, oChart, oDP)
+
+        Assert.Equal(abySaved, oCopy.GetSettings())
+        Assert.Equal(oGraph.Type, oCopy.Type)
+        Assert.Equal(7, CInt(oCopy.GetTag()))
+    End Sub
+
+    ''' <summary>
+    ''' The alert lines keep their alert flag and its enabling through saving: the process part
+    ''' reads them from the saved drawings by the common ids 108 and 109.
+    ''' </summary>
+    <Theory>
+    <InlineData(GetType(CDrawTrendline))>
+    <InlineData(GetType(CDrawAlert))>
+    <InlineData(GetType(CDrawEights))>
+    Public Sub AlertLinesKeepTheirAlertWhenSaved(ByVal oType As Type)
+        Dim oGraph As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        oGraph.SetProperties(enuTrendlineProp.enuLinePropAlert, True)
+        oGraph.SetProperties(enuTrendlineProp.enuLinePropAlertEnabled, False)
+
+        Dim oCopy As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        oCopy.SetSettings(oGraph.GetSettings())
+
+        Assert.True(CBool(oCopy.GetProperties(enuTrendlineProp.enuLinePropAlert)))
+        Assert.False(CBool(oCopy.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)))
+    End Sub
+
+    <Fact>
+    Public Sub AlertLineShowsTheAlertTextureOfTheProgramFolder()
+        Dim oLine As New CDrawTrendline
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oLine)
+        oChart.Place(oLine, 2, 10, 4, 12)
+        oLine.SetProperties(enuTrendlineProp.enuLinePropAlert, True)
+
+        oChart.Paint()
+
+        Assert.Equal(VelnoMex.modAppUtils.AppPath & "\Textures\AlertGraph.bmp", oChart.Textures.Single())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsDialogOpensAndSavesTheLine()
+        Dim oLine As New CDrawTrendline
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oLine)
+        oChart.Place(oLine, 2, 10, 4, 12)
+        Dim bShown As Boolean
+
+        ' The user sets the width to 3 and presses OK.
+        Using oUser As New Timer With {.Interval = 100}
+            AddHandler oUser.Tick, Sub()
+                                       For Each oForm As Form In Application.OpenForms
+                                           If oForm.Name <> "frmTrendLineSet" OrElse Not oForm.Visible Then Continue For
+                                           oUser.Stop()
+                                           bShown = True
+                                           CType(oForm.Controls.Find("UdLineWidth", True).Single(), NumericUpDown).Value = 3
+                                           CType(oForm.Controls.Find("cmdOK", True).Single(), Button).PerformClick()
+                                       Next
+                                   End Sub
+            oUser.Start()
+            Assert.True(oLine.DoSettings(Nothing))
+        End Using
+
+        Assert.True(bShown)
+        Assert.Equal(3, CInt(oLine.GetProperties(enuTrendlineProp.enuLinePropWidth)))
+        Assert.Equal(2, oChart.Changes)
+    End Sub
+
+    <Fact>
+    Public Sub SystemPlotPutsAPluginsLineOnTheChart()
+        Dim oChart As New CMadeChart(20, 0, 40)
+        Dim oPlot As IOTSystemPlotEx = New CSystemPlot
+        oPlot.Initialize(oChart, RisingBars(), enuPeriodicity.enuPeriodDaily, 1, "Made", enuPlotType.enuPlotTypeSystem, enuPCDChartZone.enuChartZonePricePlot)
+
+        oPlot.PlotPriceLine(1, 10, 5, 15, ColorTranslator.ToOle(Color.Red), enuLineStyle.enuLineStyleSolid, 1)
+
+        Assert.Equal(1, oPlot.NumGraphs())
+        Assert.Equal(New Single()() {New Single() {1, 10, 5, 15}}, Drawn(oChart))
+    End Sub
+End Class
