@@ -74,6 +74,26 @@ Friend Class CDrawSettingsRewardRisk
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the fields in the order FromBinary reads them.
+    ''' </summary>
+    Protected Overrides Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter)
+        MyBase.ToBinary(oWriter)
+        oWriter.Write(CShort(bExtendLines))
+        oWriter.Write(CShort(bPriceLabels))
+        oWriter.Write(fWidth)
+        oWriter.Write(CShort(nPeriod))
+        oWriter.Write(CShort(nRealLine))
+        oWriter.Write(lTag)
+        oWriter.Write(CInt(nChartZone))
+        oWriter.Write(nCompression)
+        oWriter.Write(sTPExchange)
+        oWriter.Write(nDecimals)
+        oWriter.Write(fRatio)
+        oWriter.Write(nScaleType)
+        oWriter.Write(CShort(bShowAcrossTimeframes))
+    End Sub
+
     Protected Overrides Function CheckGraphType() As Boolean
         Return (mnGraphType = enuGraphType.enuGraphTypeRewardRisk)
     End Function

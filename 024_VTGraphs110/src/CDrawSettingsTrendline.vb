@@ -69,6 +69,23 @@ Friend Class CDrawSettingsTrendline
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the fields in the order FromBinary reads them.
+    ''' </summary>
+    Protected Overrides Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter)
+        MyBase.ToBinary(oWriter)
+        oWriter.Write(nRealLine)
+        oWriter.Write(nChartZone)
+        oWriter.Write(lTag)
+        oWriter.Write(CShort(bAlert))
+        oWriter.Write(CShort(nPeriod))
+        oWriter.Write(CShort(bEnabled))
+        oWriter.Write(nCompression)
+        oWriter.Write(sTPExchange)
+        oWriter.Write(sTemplate)
+        oWriter.Write(CShort(bShowAcrossTimeframes))
+    End Sub
+
     Protected Overrides Function CheckGraphType() As Boolean
         CheckGraphType = (mnGraphType = enuGraphType.enuGraphTypeSegment) Or (mnGraphType = enuGraphType.enuGraphTypeSupport) _
         Or (mnGraphType = enuGraphType.enuGraphTypeRay) Or (mnGraphType = enuGraphType.enuGraphTypeLine)

@@ -87,6 +87,31 @@ Friend Class CDrawSettingsFulcrum
         nFulcrumStyle = oReader.ReadInt16()
     End Sub
 
+    ''' <summary>
+    ''' Writes the fields in the order FromBinary reads them.
+    ''' </summary>
+    Protected Overrides Sub ToBinary(ByVal oWriter As IO.BinaryWriter)
+        MyBase.ToBinary(oWriter)
+        oWriter.Write(dDateMid.ToOADate)
+        oWriter.Write(fPriceMid)
+        oWriter.Write(nRealLine)
+        oWriter.Write(nChartZone)
+        oWriter.Write(lTag)
+        oWriter.Write(CShort(nPeriod))
+        oWriter.Write(CShort(bEnabled))
+        oWriter.Write(nCompression)
+        oWriter.Write(sTPExchange)
+        oWriter.Write(nTradingCushionWidth)
+        oWriter.Write(nTradingCushionColor)
+        oWriter.Write(CShort(nTradingCushionStyle))
+        oWriter.Write(nFulcrumCushionWidth)
+        oWriter.Write(nFulcrumCushionColor)
+        oWriter.Write(CShort(nFulcrumCushionStyle))
+        oWriter.Write(nFulcrumWidth)
+        oWriter.Write(nFulcrumColor)
+        oWriter.Write(CShort(nFulcrumStyle))
+    End Sub
+
 
     '==================================================================
     Protected Overrides Function CheckGraphType() As Boolean

@@ -77,13 +77,13 @@ Friend Class CTradePeriodPC
 
     Friend Overrides ReadOnly Property Country() As String
         Get
-            Country = moTradePeriod.Country
+            Country = Country
         End Get
     End Property
 
     Friend Overrides ReadOnly Property Exchange() As String
         Get
-            Exchange = moTradePeriod.Exchange
+            Exchange = Exchange
         End Get
     End Property
 

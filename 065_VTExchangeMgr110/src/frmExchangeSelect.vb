@@ -12,9 +12,9 @@ Imports VelnoMex
 Friend Class frmExchangeSelect
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents lstExchanges As New ListBox
-    Friend WithEvents cmdOK As New Button
-    Friend WithEvents cmdCancel As New Button
+    Public WithEvents lstExchanges As New ListBox
+    Public WithEvents cmdOK As New Button
+    Public WithEvents cmdCancel As New Button
 
     Private msCountry As String = String.Empty
     Private msExchange As String = String.Empty

@@ -626,8 +626,8 @@ End Class
 
         Do While (True)
             Try
-                ' The host name is resolved again on every restart. mnAdapter is 1-based, so
-                ' adapter 1 binds AddressList(0).
+                ' The host (appSettings ListenHost, else this computer's name) is resolved again
+                ' on every restart. mnAdapter is 1-based, so adapter 1 binds AddressList(0).
                 oHostEntry = Dns.Resolve(CAppConfig.GetString("appSettings", "ListenHost", Dns.GetHostName))
 
                 For nIdx = 0 To aoSocket.Length - 1

@@ -44,7 +44,6 @@ Public Class CServerScanAPI
     moLogin = New CLogin(moCommManager, Me)
     moGeometryUpd = New CGeometryUpdate(moCommManager, Me, moLogin)
     moGeometryHist = New CGeometryHistory(moCommManager, Me, moLogin, moGeometryUpd)
-    moListPC = New SortedList
   End Sub
 
   Public Event OnLogon(ByVal nStatus As enuNSError)

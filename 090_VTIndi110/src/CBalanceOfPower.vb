@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CBalanceOfPower
     Inherits ZenveLor.CIndicatorBase
 
+   Public Sub New()
+      InitializeDescription("Balance of Power", "BOP", "How far the close ran from the open as a share of the bar's range, averaged over the periods.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+      InitializeParameters(1, New String() {"Periods"}, _
+                           New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                           New Single() {14})
+      InitializeDisplaySettings(1, New String() {"Balance of Power"})
+   End Sub
+
 #Region "Indicator Implementation"
 
    Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, _

@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CBearPower
     Inherits ZenveLor.CIndicatorBase
 
+   Public Sub New()
+      InitializeDescription("Bear Power", "BEAR", "The low less the exponential average of the close over the periods.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+      InitializeParameters(1, New String() {"Periods"}, _
+                           New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                           New Single() {13})
+      InitializeDisplaySettings(1, New String() {"Bear Power"})
+   End Sub
+
 #Region "Indicator Implementation"
 
    Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, _

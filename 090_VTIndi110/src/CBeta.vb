@@ -7,6 +7,16 @@ Imports ZenveLor
 Public NotInheritable Class CBeta
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Beta", "BETA", "Beta of the closes against the closes of a reference symbol over the period.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(2, New String() {"Period", "Reference Symbol"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString}, _
+                             New Single() {20, 0})
+        InitializeParametersString(1, New Integer() {1}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Beta"})
+    End Sub
+
     ''' <summary>
     ''' The lowest finite Single; marks bars with no usable value.
     ''' </summary>

@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CBollingerBands
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Bollinger Bands", "BOL", "A simple moving average of the close with bands the given number of standard deviations above and below it.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(2, New String() {"Periods", "Deviations"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+                             New Single() {20, 2})
+        InitializeDisplaySettings(3, New String() {"Upper Band", "Middle Band", "Lower Band"})
+    End Sub
+
     Private Const mnPARAM_PERIODS As Integer = 0
     Private Const mnPARAM_DEVIATIONS As Integer = 1
 

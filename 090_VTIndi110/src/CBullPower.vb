@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CBullPower
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Bull Power", "BULL", "The high less the exponential average of the close over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {13})
+        InitializeDisplaySettings(1, New String() {"Bull Power"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, _
                              ByVal oIndicators As ZenveLor.CIndicatorLibBase, _
                              ByVal oPlot As ZenveLor.CSystemPlotExBase, _

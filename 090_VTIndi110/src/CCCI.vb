@@ -10,6 +10,15 @@ Imports VelnoMex
 Public NotInheritable Class CCCI
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Commodity Channel Index", "CCI", "Distance of the typical price from its average over 0.015 times its mean deviation.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"CCI"})
+    End Sub
+
     ''' <summary>
     ''' Draws CCI over all NumRec bars with three fixed guide lines at +100, 0 and -100. Nothing is
     ''' drawn when indCCI returns False.

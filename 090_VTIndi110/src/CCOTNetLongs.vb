@@ -8,6 +8,12 @@ Imports VelnoMex, ZenveLor, System.Drawing
 Public NotInheritable Class CCOTNetLongs
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("COT Net Longs", "COT_NET", "Net long positions of the commercials, the non-commercials and the non-reportables from the Commitments of Traders data.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(3, New String() {"Commercials", "Non-Commercials", "Non-Reportables"})
+    End Sub
+
     ''' <summary>
     ''' GetEntryFilterData
     ''' </summary>

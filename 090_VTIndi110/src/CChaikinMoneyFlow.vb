@@ -10,6 +10,15 @@ Imports VelnoMex
 Public NotInheritable Class CChaikinMoneyFlow
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Chaikin Money Flow", "CHMF", "Volume weighted by where the close lies in each bar, summed over the periods as a share of the volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {21})
+        InitializeDisplaySettings(1, New String() {"Chaikin Money Flow"})
+    End Sub
+
     Public Const FLT_FLOOR As Single = -3.4028235E+38F
 
     ''' <summary>

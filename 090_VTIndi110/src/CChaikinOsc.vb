@@ -10,6 +10,12 @@ Imports VelnoMex
 Public NotInheritable Class CChaikinOsc
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Chaikin Oscillator", "CHOSC", "The 3-bar less the 10-bar exponential average of the accumulation/distribution line.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeDisplaySettings(1, New String() {"Chaikin Oscillator"})
+    End Sub
+
     ''' <summary>
     ''' Draws the Chaikin Oscillator from high, low, close and volume. It takes no period, so no
     ''' parameter value is read here.

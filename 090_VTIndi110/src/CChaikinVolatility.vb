@@ -10,6 +10,15 @@ Imports VelnoMex
 Public NotInheritable Class CChaikinVolatility
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Chaikin Volatility", "CHVTY", "Rate of change of the averaged high-low range over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {10})
+        InitializeDisplaySettings(1, New String() {"Chaikin Volatility"})
+    End Sub
+
     ''' <summary>
     ''' Draws Chaikin Volatility from high and low only, with an automatic scale.
     ''' </summary>

@@ -10,6 +10,15 @@ Imports VelnoMex
 Public Class CChandeMomentum
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Chande Momentum Oscillator", "CMO", "Sum of up moves less sum of down moves over their total, over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Chande Momentum"})
+    End Sub
+
     Public Const FLT_FLOOR As Single = -3.4028235E+38F
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean

@@ -10,6 +10,15 @@ Imports VelnoMex
 Public NotInheritable Class CChoppiness
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Choppiness Index", "CHP", "Sum of the true ranges over the periods against the period's high-low range, on a log scale from trending (low) to choppy (high).")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Choppiness"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         'PURPOSE: Validate indicator input parameters
         'PARAMETERS: sErrorDescription - explaination of error

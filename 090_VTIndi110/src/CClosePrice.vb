@@ -10,6 +10,12 @@ Imports VelnoMex
 Public NotInheritable Class CClosePrice
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Close", "CLOSE", "The closing prices.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeDisplaySettings(1, New String() {"Close"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Dim sInnerStackTrace As String = String.Empty
 

@@ -7,6 +7,12 @@ Imports VelnoMex, ZenveLor, System.Drawing
 Public NotInheritable Class CDaysToEarnings
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("DaysToEarnings", "DTE", "The number of days left to the next earnings report.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"Days To Earnings"})
+    End Sub
+
 
     'Inherited from Indicator Base class
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

@@ -8,6 +8,15 @@ Imports VelnoMex, ZenveLor, System.Drawing
 Public NotInheritable Class CDetrendedPriceOscillator
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Detrended Price Oscillator", "DPO", "The close less its moving average shifted back half the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"DPO"})
+    End Sub
+
     ' Purpose: Call indicator calculation procedures and plot results
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Const sPROCEDURE As String = "CDetrendedPriceOscillator.Plot"

@@ -8,6 +8,15 @@ Imports ZenveLor, VelnoMex
 Public Class CDirectionalIndexMinus
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Directional Index Minus", "DI_MINUS", "Wilder's minus directional indicator, the smoothed downward movement as a percentage of the true range.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"-DI"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sPROCEDURE As String = "CDirectionalIndexMinus.ValidParameters"
         Dim sNativeStackInfo As String = [String].Empty

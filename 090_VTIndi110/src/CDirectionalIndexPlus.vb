@@ -8,6 +8,15 @@ Imports ZenveLor, VelnoMex
 Public Class CDirectionalIndexPlus
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Directional Index Plus", "DI_PLUS", "Wilder's plus directional indicator, the smoothed upward movement as a percentage of the true range.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"+DI"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sPROCEDURE As String = "CDirectionalIndexPlus.ValidParameters"
         Dim sNativeStackInfo As String = [String].Empty

@@ -7,6 +7,15 @@ Imports VelnoMex, ZenveLor, System.Drawing
 Public NotInheritable Class CDonchianChannels
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Donchian Channels", "DC", "The highest high and the lowest low of the periods, shifted by the offset.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(2, New String() {"Periods", "Offset"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, _
+                             New Single() {20, 0})
+        InitializeDisplaySettings(2, New String() {"Upper Channel", "Lower Channel"})
+    End Sub
+
     ''' <summary>
     ''' These are indexes into mafParamValue: periods at 0 and offset at 1.
     ''' </summary>

@@ -12,6 +12,15 @@ Imports VelnoMex.modUtility
 Public NotInheritable Class CDynamicTarget
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Dynamic Target", "DT", "Price targets and losses projected from the average swing between the latest pivots.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(19, New String() {"Target Mode", "Target Preset", "Target 1", "Target 1 Percent", "Target 2", "Target 2 Percent", "Target 3", "Target 3 Percent", "Plot 3rd Target", "Plot Loss", "Loss Base", "Loss", "Pivot Sensitivity", "Pivot Strength", "Pivots", "Two-Sided Pivots", "Mark Swings", "Cycle", "Time Projection"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {3, 0, 1, 38, 1, 50, 1, 62, 1, 1, 100, 50, 1, 3, 4, 1, 1, 0, 0})
+        InitializeDisplaySettings(6, New String() {"Swings", "Cycle", "Long Targets", "Short Targets", "Loss", "Time Projection"})
+    End Sub
+
 
 #Region " Data Members "
 

@@ -10,6 +10,16 @@ Imports ZenveLor
 ''' <remarks></remarks>
 Public NotInheritable Class CEaseofMovement
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Ease of Movement", "EOM", "The move of the bar's midpoint per unit of volume and range, averaged over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Ease of Movement"})
+    End Sub
+
     ' ********************************************************
     ' Routine:          Plot()
     ' Action:           Plot the Indicator

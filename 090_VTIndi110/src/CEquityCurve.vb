@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CEquityCurve
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Equity Curve", "EQUITY", "The account balance the strategies' trades build from the starting balance.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(4, New String() {"Starting Balance", "Entry Commission", "Exit Commission", "Slippage"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {10000, 0, 0, 0})
+        InitializeDisplaySettings(1, New String() {"Equity"})
+    End Sub
+
     ''' <summary>
     ''' Both bounds lie inside the Single range of about plus or minus 3.4E+38, so they are finite
     ''' values, not infinities.

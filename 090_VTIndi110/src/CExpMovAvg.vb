@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CExpMovAvg
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Exponential Moving Average", "EMA", "Exponential moving average of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"EMA"})
+    End Sub
+
     ' ********************************************************
     ' Routine:          Plot()
     ' Action:           Plot the Indicator

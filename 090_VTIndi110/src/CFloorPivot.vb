@@ -8,6 +8,15 @@ Imports ZenveLor
 Public Class CFloorPivot
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Floor Pivots", "FLOOR", "The floor trader's pivot, supports and resistances of each session, from the session before.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(2, New String() {"Show Level", "Last Session Only"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {6, 0})
+        InitializeDisplaySettings(11, New String() {"Resistance 1", "Resistance 2", "Resistance 3", "Resistance 4", "Support 1", "Support 2", "Support 3", "Support 4", "Pivot", "Bottom Pivot", "Top Pivot"})
+    End Sub
+
     ''' <summary>
     ''' Supports are negative and resistances positive, so one range check from SupportLevel4 (-5)
     ''' to AllLevels (6) accepts every valid choice. AllLevels sits one above ResistLevel4 and is

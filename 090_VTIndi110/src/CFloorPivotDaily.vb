@@ -5,6 +5,15 @@ Imports ZenveLor
 Public Class CFloorPivotDaily
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Floor Pivots Daily", "FLOORD", "The floor trader's pivot, supports and resistances of each day, from the day before.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(2, New String() {"Show Level", "Last Day Only"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {6, 0})
+        InitializeDisplaySettings(11, New String() {"Resistance 1", "Resistance 2", "Resistance 3", "Resistance 4", "Support 1", "Support 2", "Support 3", "Support 4", "Pivot", "Bottom Pivot", "Top Pivot"})
+    End Sub
+
     ''' <summary>
     ''' Negative values are the bottom pivot and supports, positive ones the top pivot and
     ''' resistances. This lets ValidParameters range-check the raw parameter, and 6 selects

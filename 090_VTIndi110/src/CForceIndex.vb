@@ -9,6 +9,12 @@ Imports ZenveLor
 Public NotInheritable Class CForceIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Force Index", "FORCE", "The change of the close times the volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeDisplaySettings(1, New String() {"Force Index"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Dim sCurrentLocation As String = String.Empty
         Try

@@ -11,6 +11,15 @@ Imports VTUtil110
 Public Class CForecastOscillator
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Forecast Oscillator", "FOSC", "The close's percent distance from its linear regression forecast, with a trigger line.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+    InitializeParameters(2, New String() {"Periods", "Trigger Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {14, 3})
+    InitializeDisplaySettings(2, New String() {"Forecast Oscillator", "Trigger"})
+  End Sub
+
   ''' <summary>
   ''' Equals Single.MinValue, the most negative finite Single.
   ''' </summary>

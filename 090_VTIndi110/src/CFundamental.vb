@@ -7,6 +7,18 @@ Imports VTUtil110
 Public NotInheritable Class CFundamental
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Fundamental", "FUND", "One historical fundamental field of the symbol.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(1, New String() {"Field"}, _
+                         New enuParamType() {enuParamType.enuParamTypeEnum}, _
+                         New Single() {1})
+    InitializeParameterDisplaySettings(New Single() {1}, New Single() {14}, Nothing, New Integer() {15}, _
+                                       New Integer()() {New Integer() {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14}}, _
+                                       New String()() {New String() {"Not Set", "Basic EPS", "Net Income", "Operating Income", "Cash and Equivalents", "Free Cash Flow", "Net Cash from Operating Activities", "Total Debt/Equity Ratio", "Operating Profit", "Operating Income before Depreciation", "Gross Margin", "LTM Profit Margin from Total Operations", "Earnings Date", "Earnings Estimate", "Days to Earnings"}})
+    InitializeDisplaySettings(1, New String() {"Fundamental"})
+  End Sub
+
   Public ReadOnly Property Description() As String
     Get
 

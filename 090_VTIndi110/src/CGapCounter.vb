@@ -11,6 +11,15 @@ Imports VTUtil110
 Public NotInheritable Class CGapCounter
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Gap Counter", "GAPCNT", "The number of bars since the last significant gap up or down.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(5, New String() {"Periods", "Gap Size", "Units", "ATR Periods", "Gap Method"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, _
+                         New Single() {20, 1, 1, 14, 2})
+    InitializeDisplaySettings(1, New String() {"Gap Counter"})
+  End Sub
+
   ''' <summary>
   ''' The values match parameter 4, which ValidParameters limits to 0 through 2.
   ''' </summary>

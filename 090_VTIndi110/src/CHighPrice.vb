@@ -12,6 +12,12 @@ Imports ZenveLor
 Public NotInheritable Class CHighPrice
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("High", "HIGH", "The high prices.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeDisplaySettings(1, New String() {"High"})
+  End Sub
+
   ''' <summary>
   ''' Draws the high price of every bar, unchanged.
   ''' </summary>

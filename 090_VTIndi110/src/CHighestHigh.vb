@@ -11,6 +11,15 @@ Imports VTUtil110
 Public NotInheritable Class CHighestHigh
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Highest High", "HHV", "The highest high of the periods.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeParameters(1, New String() {"Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                         New Single() {20})
+    InitializeDisplaySettings(1, New String() {"Highest High"})
+  End Sub
+
   ''' <summary>
   ''' Passes ArrHigh and a window of parameter 0 bars, rounded to Integer, to indHighestHigh. The
   ''' line is drawn only when that call succeeds.

@@ -11,6 +11,15 @@ Imports VTUtil110
 Public NotInheritable Class CHighestVolume
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Highest Volume", "HVV", "The highest volume of the periods.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeVolumeBased)
+    InitializeParameters(1, New String() {"Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                         New Single() {20})
+    InitializeDisplaySettings(1, New String() {"Highest Volume"})
+  End Sub
+
   ''' <summary>
   ''' Feeds ArrVolume to indHighestHigh, the same routine CHighestHigh feeds with ArrHigh, over a
   ''' window of parameter 0 bars.

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public Class CIndMoneyFlow
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Money Flow", "MF", "Money flow of the closes and volume over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Money Flow"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sPROC As String = "CIndMoneyFlow.ValidParameters"
         Dim sERROR_DESC As String = String.Empty

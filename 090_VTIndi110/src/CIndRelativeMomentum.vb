@@ -7,6 +7,17 @@ Imports VelnoMex
 ''' over the same bars. Zero periods selects the blended multi-lookback form.
 ''' </summary>
 Public Class CIndRelativeMomentum : Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Relative Momentum", "RelMom", "The symbol's percent change less the benchmark's over the periods; 0 periods blends 5, 10 and 20 bars.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Periods", "Benchmark Symbol"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString}, _
+                             New Single() {0, 0})
+        InitializeParametersString(1, New Integer() {1}, New String() {"SPY"})
+        InitializeDisplaySettings(1, New String() {"Relative Momentum"})
+    End Sub
+
     Dim moDataCache As CCustomDataCache
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean

@@ -39,8 +39,8 @@ Partial Public Class CIndicatorLib
             If nNumRec <= 0 Then GoTo ErrExit
             If nPeriods > ((nStartRec + nNumRec) - 1) Or nPeriods <= 0 Then GoTo ErrExit
 
-            ' The true range is averaged with a simple moving average to give the ATR, which
-            ' indADX also receives.
+            ' The true range is averaged with a simple moving average to give the ATR; indADX then
+            ' writes its ADXR over the true range, which is no longer needed.
             bReturn = indTrueRange(nStartRec, nNumRec, afHigh, afLow, afClose, fTrueRange)
             If bReturn = False Then GoTo ErrExit
 
@@ -48,7 +48,7 @@ Partial Public Class CIndicatorLib
             bReturn = indSimpleMovAvg(nStartRec, nNumRec, fTrueRange, nPeriods, fATR)
             If bReturn = False Then GoTo ErrExit
 
-            bReturn = indADX(nStartRec, nNumRec, afHigh, afLow, afClose, nPeriods, fADX, fDIPlus, fDIMinus, fATR)
+            bReturn = indADX(nStartRec, nNumRec, afHigh, afLow, afClose, nPeriods, fADX, fTrueRange, fDIPlus, fDIMinus)
             If bReturn = False Then GoTo ErrExit
 
             ' ReDim without Preserve discards any earlier contents; every slot is rewritten below.
@@ -92,7 +92,7 @@ ErrExit:
             If lNumRec <= 0 Then GoTo ErrExit
             ' nPeriods must lie between 1 and the last index, lStartRec + lNumRec - 1.
             If nPeriods > ((lStartRec + lNumRec) - 1) Or nPeriods <= 0 Then GoTo ErrExit
-            ' The native routine is handed the element at lStartRec and lNumRec as the count. The
+            ' The routine reads the input from lStartRec with lNumRec as the count. The
             ' input must therefore reach index lStartRec + lNumRec - 1, and the output is sized to
             ' match next.
             If lStartRec + lNumRec > afData.Length Then GoTo ErrExit
@@ -100,7 +100,7 @@ ErrExit:
             ' Preserve keeps any values the caller already holds before lStartRec.
             ReDim Preserve afExpMovAvg(lStartRec + lNumRec - 1)
 
-            indExpMovAvg = indExpMovAvgCPP(afData(lStartRec), nPeriods, afExpMovAvg(lStartRec), lNumRec)
+            indExpMovAvg = indExpMovAvgCPP(afData, nPeriods, afExpMovAvg, lNumRec, lStartRec)
             If indExpMovAvg = False Then GoTo ErrExit
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sThisProcedure)
@@ -182,8 +182,8 @@ ErrExit:
 
             ReDim Preserve afMACD(lStartRec + lNumRec - 1)
 
-            lRetCode = indMacdCPP(afData(lStartRec), nPeriod1, nPeriod2, afMACD(lStartRec), lNumRec)
-            ' The native routine signals success with any nonzero code.
+            lRetCode = indMacdCPP(afData, nPeriod1, nPeriod2, afMACD, lNumRec, lStartRec)
+            ' The routine signals success with any nonzero code.
             indMACD = (lRetCode <> 0)
             If indMACD = False Then GoTo ErrExit
 
@@ -207,7 +207,7 @@ ErrExit:
 
             ReDim Preserve afMomentum(lStartRec + lNumRec - 1)
 
-            lRetCode = indMomentumCPP(afClose(lStartRec), nPeriods, afMomentum(lStartRec), lNumRec)
+            lRetCode = indMomentumCPP(afClose, nPeriods, afMomentum, lNumRec, lStartRec)
             indMomentum = (lRetCode <> 0)
             If indMomentum = False Then GoTo ErrExit
 
@@ -231,7 +231,7 @@ ErrExit:
 
             ReDim Preserve afMoneyFlow(lStartRec + lNumRec - 1)
 
-            bRetCode = indMoneyFlowIndexCPP(afHigh(lStartRec), afLow(lStartRec), afClose(lStartRec), afVolume(lStartRec), nPeriods, afMoneyFlow(lStartRec), lNumRec)
+            bRetCode = indMoneyFlowIndexCPP(afHigh, afLow, afClose, afVolume, nPeriods, afMoneyFlow, lNumRec, lStartRec)
             indMoneyFlowIndex = (bRetCode <> False)
             If indMoneyFlowIndex = False Then GoTo ErrExit
 
@@ -445,9 +445,9 @@ ErrExit:
 
             ReDim Preserve afNegVolume(lStartRec + lNumRec - 1)
 
-            ' The native routine gets the element at lStartRec of each series and lNumRec as the
+            ' The routine reads each series from lStartRec with lNumRec as the
             ' count; a False return ends with False.
-            bRetCode = indNegVolIndexCPP(afClose(lStartRec), afVolume(lStartRec), afNegVolume(lStartRec), lNumRec)
+            bRetCode = indNegVolIndexCPP(afClose, afVolume, afNegVolume, lNumRec, lStartRec)
             indNegVolumeIndexExp = (bRetCode <> False)
             If indNegVolumeIndexExp = False Then GoTo ErrExit
 
@@ -470,7 +470,7 @@ ErrExit:
 
             ReDim Preserve afPosVolume(lStartRec + lNumRec - 1)
 
-            bRetCode = indPosVolIndexCPP(afClose(lStartRec), afVolume(lStartRec), afPosVolume(lStartRec), lNumRec)
+            bRetCode = indPosVolIndexCPP(afClose, afVolume, afPosVolume, lNumRec, lStartRec)
             indPosVolumeIndexExp = (bRetCode <> False)
             If indPosVolumeIndexExp = False Then GoTo ErrExit
 
@@ -532,7 +532,7 @@ ErrExit:
 
             ReDim Preserve afOBVolume(lStartRec + lNumRec - 1)
 
-            bRetCode = indOnBalanceVolCPP(afClose(lStartRec), afVolume(lStartRec), afOBVolume(lStartRec), lNumRec)
+            bRetCode = indOnBalanceVolCPP(afClose, afVolume, afOBVolume, lNumRec, lStartRec)
             indOnBalanceVol = (bRetCode <> False)
             If indOnBalanceVol = False Then GoTo ErrExit
 

@@ -95,8 +95,8 @@ Partial Public Class CIndicatorLib
 
             ' The output is sized first so that afStdErr(lStartRec) exists when the element is
             ' passed. CBool turns any nonzero result into True.
-            indStdErrReg = CBool(indStdErrRegCPP(afData(lStartRec), nPeriods,
-                                                    afStdErr(lStartRec), lNumRec))
+            indStdErrReg = CBool(indStdErrRegCPP(afData, nPeriods,
+                                                    afStdErr, lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -309,11 +309,11 @@ Partial Public Class CIndicatorLib
             ReDim Preserve afKPerc(0 To (lStartRec + lNumRec - 1))
             ReDim Preserve afDPerc(0 To (lStartRec + lNumRec - 1))
 
-            ' Both outputs are resized first so that the elements at lStartRec exist when passed.
+            ' Both outputs are resized first so that the records from lStartRec exist when written.
             ' Preserve keeps values below lStartRec.
-            indStochastic = CBool(indStochasticCPP(afHigh(lStartRec), afLow(lStartRec), afClose(lStartRec),
-                                                    nPeriodK, nPeriodKslow, nPeriodD, afKPerc(lStartRec), afDPerc(lStartRec),
-                                                    lNumRec))
+            indStochastic = CBool(indStochasticCPP(afHigh, afLow, afClose,
+                                                    nPeriodK, nPeriodKslow, nPeriodD, afKPerc, afDPerc,
+                                                    lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -335,7 +335,7 @@ Partial Public Class CIndicatorLib
 
             ReDim Preserve afTrix(0 To (lStartRec + lNumRec - 1))
             ' Only lNumRec is checked here; nPeriods is passed on as given.
-            indTrix = CBool(indTrixCPP(afClose(lStartRec), nPeriods, afTrix(lStartRec), lNumRec))
+            indTrix = CBool(indTrixCPP(afClose, nPeriods, afTrix, lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -360,8 +360,8 @@ Partial Public Class CIndicatorLib
             ' change redim to match what the ta_lib standard timeseries do
             ReDim Preserve afTrixMomentum(0 To lStartRec + lNumRec - 1)
 
-            indTrixMomentum = CBool(indTrixMomentumCPP(afClose(lStartRec), nPeriods,
-                                                        afTrixMomentum(lStartRec), lNumRec))
+            indTrixMomentum = CBool(indTrixMomentumCPP(afClose, nPeriods,
+                                                        afTrixMomentum, lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -604,8 +604,8 @@ Partial Public Class CIndicatorLib
             ' Arguments go open, close, high, low, volume, which differs from this method's
             ' parameter order; the positional order here decides which series the routine reads.
             ' nType comes after lNumRec.
-            indVolAccumulation = CBool(indVolAccumulationCPP(afOpen(lStartRec), afClose(lStartRec), afHigh(lStartRec), _
-                                                              afLow(lStartRec), afVolume(lStartRec), nPeriods, afVolAccumulation(lStartRec), lNumRec, nType))
+            indVolAccumulation = CBool(indVolAccumulationCPP(afOpen, afClose, afHigh, _
+                                                              afLow, afVolume, nPeriods, afVolAccumulation, lNumRec, nType, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -628,8 +628,8 @@ Partial Public Class CIndicatorLib
             If lNumRec <= 0 Then Exit Function
 
             ReDim Preserve afVolOsc(0 To lStartRec + lNumRec - 1)
-            indVolOsc = CBool(indVolOscCPP(afVolume(lStartRec), nPeriods1, nPeriods2, _
-                                         afVolOsc(lStartRec), lNumRec))
+            indVolOsc = CBool(indVolOscCPP(afVolume, nPeriods1, nPeriods2, _
+                                         afVolOsc, lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -649,8 +649,8 @@ Partial Public Class CIndicatorLib
             If lNumRec <= 0 Then Exit Function
 
             ReDim Preserve afWeightedMovAvg(0 To lStartRec + lNumRec - 1)
-            indWeightedMovAvg = CBool(indWeightedMovAvgCPP(afData(lStartRec), nPeriods, _
-                                                            afWeightedMovAvg(lStartRec), lNumRec))
+            indWeightedMovAvg = CBool(indWeightedMovAvgCPP(afData, nPeriods, _
+                                                            afWeightedMovAvg, lNumRec, lStartRec))
 
         Catch e As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeExceptionInfo)
             ZenveLor.modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo)
@@ -674,7 +674,7 @@ Partial Public Class CIndicatorLib
             If lNumRec <= 0 Then Exit Function
 
             ReDim Preserve afWILLR(0 To lStartRec + lNumRec - 1)
-            indWillR = CBool(indWILLRCPP(afHigh(lStartRec), afLow(lStartRec), afClose(lStartRec), nPeriods, afWILLR(lStartRec), lNumRec))
+            indWillR = CBool(indWILLRCPP(afHigh, afLow, afClose, nPeriods, afWILLR, lNumRec, lStartRec))
 
             ' negate return values
             For i = lStartRec To lStartRec + lNumRec - 1
@@ -709,7 +709,7 @@ Partial Public Class CIndicatorLib
 
             'Retreive minimum value
             fMin = afValues(nStartRec)
-            For nRec = nStartRec + 1 To nNumRec - 1
+            For nRec = nStartRec + 1 To nStartRec + nNumRec - 1
                 If afValues(nRec) < fMin Then
                     fMin = afValues(nRec)
                 End If

@@ -59,19 +59,19 @@ Partial Public Class CIndicatorLib
         Try
             If lNumRec > 0 Then
                 ' Preserve keeps values below lStartRec, so the output must be sized to the last
-                ' bar before the native routine writes into it. Elements past that bar are
+                ' bar before the routine writes into it. Elements past that bar are
                 ' dropped.
                 ReDim Preserve afAccumDist(lStartRec + lNumRec - 1)
 
-                ' The native routine gets element lStartRec of each series plus the count lNumRec.
-                ' A nonzero native result means success. With lNumRec ≤ 0 nothing is touched and
+                ' The routine reads each series from lStartRec for the count lNumRec.
+                ' A nonzero result means success. With lNumRec ≤ 0 nothing is touched and
                 ' the result is False.
-                indAccumDist = Not (indAccumDistCPP(afHigh(lStartRec), _
-                                        afLow(lStartRec), _
-                                        afClose(lStartRec), _
-                                        afVolume(lStartRec), _
-                                        afAccumDist(lStartRec), _
-                                        lNumRec) = 0)
+                indAccumDist = Not (indAccumDistCPP(afHigh, _
+                                        afLow, _
+                                        afClose, _
+                                        afVolume, _
+                                        afAccumDist, _
+                                        lNumRec, lStartRec) = 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -101,17 +101,17 @@ Partial Public Class CIndicatorLib
                 ReDim Preserve afADXR(lStartRec + lNumRec - 1)
 
 
-                ' The native argument order is ADX, +DI, -DI, ADXR, which differs from this
+                ' The routine's argument order is ADX, +DI, -DI, ADXR, which differs from this
                 ' method's parameters, where ADXR comes second. Keep the two lists matched.
-                indADX = Not (indADXCPP(afHigh(lStartRec), _
-                                        afLow(lStartRec), _
-                                        afClose(lStartRec), _
+                indADX = Not (indADXCPP(afHigh, _
+                                        afLow, _
+                                        afClose, _
                                         nPeriods, _
-                                        afADX(lStartRec), _
-                                        afPlusDIp(lStartRec), _
-                                        afMinusDIp(lStartRec), _
-                                        afADXR(lStartRec), _
-                                        lNumRec) = 0)
+                                        afADX, _
+                                        afPlusDIp, _
+                                        afMinusDIp, _
+                                        afADXR, _
+                                        lNumRec, lStartRec) = 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -263,12 +263,12 @@ PROC_EXIT:
                         lPeriods, _
                         afEMA)
 
-            ' The EMA of the close is computed into a local array first. Its element lStartRec is
-            ' then lined up with the low for the native routine.
-            indBearPower = Not (indBearPowerCPP(afLow(lStartRec), _
-                                    afEMA(lStartRec), _
-                                    afBearPower(lStartRec), _
-                                    lNumRec) = 0)
+            ' The EMA of the close is computed into a local array first, then lined up with the low
+            ' from lStartRec by the routine.
+            indBearPower = Not (indBearPowerCPP(afLow, _
+                                    afEMA, _
+                                    afBearPower, _
+                                    lNumRec, lStartRec) = 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
@@ -516,12 +516,12 @@ PROC_EXIT:
                         lPeriods, _
                         afEMA)
 
-            ' The EMA of the close is computed into a local array first. Its element lStartRec is
-            ' then lined up with the high for the native routine.
-            indBullPower = Not (indBullPowerCPP(afHigh(lStartRec), _
-                                    afEMA(lStartRec), _
-                                    afBullPower(lStartRec), _
-                                    lNumRec) = 0)
+            ' The EMA of the close is computed into a local array first, then lined up with the high
+            ' from lStartRec by the routine.
+            indBullPower = Not (indBullPowerCPP(afHigh, _
+                                    afEMA, _
+                                    afBullPower, _
+                                    lNumRec, lStartRec) = 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
@@ -545,12 +545,12 @@ PROC_EXIT:
             If lNumRec > 0 Then
                 ReDim Preserve afCCI(lStartRec + lNumRec - 1)
 
-                indCCI = Not (indCCICPP(afHigh(lStartRec), _
-                                        afLow(lStartRec), _
-                                        afClose(lStartRec), _
+                indCCI = Not (indCCICPP(afHigh, _
+                                        afLow, _
+                                        afClose, _
                                         nPeriods, _
-                                        afCCI(lStartRec), _
-                                        lNumRec) = 0)
+                                        afCCI, _
+                                        lNumRec, lStartRec) = 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -573,12 +573,12 @@ PROC_EXIT:
             If lNumRec > 0 Then
                 ReDim Preserve afCCI(lStartRec + lNumRec - 1)
 
-                indCCIDalriza = Not (indCCIDalrizaCPP(afHigh(lStartRec), _
-                                        afLow(lStartRec), _
-                                        afClose(lStartRec), _
+                indCCIDalriza = Not (indCCIDalrizaCPP(afHigh, _
+                                        afLow, _
+                                        afClose, _
                                         nPeriods, _
-                                        afCCI(lStartRec), _
-                                        lNumRec) = 0)
+                                        afCCI, _
+                                        lNumRec, lStartRec) = 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -600,12 +600,12 @@ PROC_EXIT:
             If lNumRec > 0 Then
                 ReDim Preserve afChaikinOsc(lStartRec + lNumRec - 1)
 
-                indChaikinOsc = Not (indChaikinOscCPP(afHigh(lStartRec), _
-                                        afLow(lStartRec), _
-                                        afClose(lStartRec), _
-                                        afVolume(lStartRec), _
-                                        afChaikinOsc(lStartRec), _
-                                        lNumRec) = 0)
+                indChaikinOsc = Not (indChaikinOscCPP(afHigh, _
+                                        afLow, _
+                                        afClose, _
+                                        afVolume, _
+                                        afChaikinOsc, _
+                                        lNumRec, lStartRec) = 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)

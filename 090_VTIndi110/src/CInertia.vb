@@ -8,6 +8,15 @@ Imports ZenveLor
 Public NotInheritable Class CInertia
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Inertia", "INERTIA", "Dorsey's inertia: the relative volatility index smoothed by a moving average.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(3, New String() {"RVI Periods", "Standard Deviation Periods", "Moving Average Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {14, 10, 20})
+        InitializeDisplaySettings(1, New String() {"Inertia"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sPROC As String = "CInertia.ValidParameters"
         Dim sERROR_DESC As String = String.Empty

@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CKeltnerChannel
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Keltner Channel", "KLT", "Bands around the average typical price, the average range above and below it.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {10})
+        InitializeDisplaySettings(2, New String() {"Upper Band", "Lower Band"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Const sPROC As String = "CKeltnerChannel.Plot"
         Dim sERROR_DESC As String = String.Empty

@@ -10,6 +10,15 @@ Imports VelnoMex
 Public Class CKlingerOscillator
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Klinger Oscillator", "KVO", "Klinger's volume oscillator with its signal line.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {13})
+        InitializeDisplaySettings(2, New String() {"Klinger Oscillator", "Signal"})
+    End Sub
+
     ''' <summary>
     ''' Equal to the negative of Single.MaxValue, the lowest finite Single.
     ''' </summary>

@@ -10,6 +10,15 @@ Imports ZenveLor
 Public NotInheritable Class CLinearRegressionCurve
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Linear Regression Curve", "LNREG", "The end point of the least-squares line over the periods, bar by bar.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Linear Regression"})
+    End Sub
+
     Private Const mnPARAM_PERIODS As Integer = 0
 
 

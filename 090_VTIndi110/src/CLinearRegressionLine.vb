@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CLinearRegressionLine
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Linear Regression Line", "LNREG_LINE", "The least-squares line over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Linear Regression Line"})
+    End Sub
+
 
 #Region "OVERRIDES"
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean

@@ -9,6 +9,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CLinearRegressionMA
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Linear Regression Moving Average", "LNREG_MA", "A moving average of the linear regression curve.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(2, New String() {"Linear Regression Periods", "Moving Average Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {14, 5})
+        InitializeDisplaySettings(1, New String() {"Linear Regression MA"})
+    End Sub
+
     ''' <summary>
     ''' These indices match the literals 0 and 1 used below; keep them in step.
     ''' </summary>

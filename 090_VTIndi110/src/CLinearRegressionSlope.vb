@@ -9,6 +9,15 @@ Imports VelnoMex
 Public Class CLinearRegressionSlope
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Linear Regression Slope", "LNREG_SLOPE", "The slope of the least-squares line over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Slope"})
+    End Sub
+
 #Region "OVERRIDES"
     '*****
     ' See VTIndicator.cls

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CLinearRegressionSlopeHist
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Linear Regression Slope Histogram", "LNREG_HIST", "Histogram of the difference of two moving averages of the linear regression slope.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(3, New String() {"Linear Regression Periods", "Moving Average Periods 1", "Moving Average Periods 2"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {14, 5, 13})
+        InitializeDisplaySettings(1, New String() {"Slope Histogram"})
+    End Sub
+
     Private Const mnPARAM_LR_PERIODS As Integer = 0
     Private Const mnPARAM_MA_PERIODS1 As Integer = 1
     Private Const mnPARAM_MA_PERIODS2 As Integer = 2

@@ -86,13 +86,13 @@ Block_Exit:
 
 		If Me.mbAllExchanges = True Then
 			' The stored Single is converted to the exchange enumeration. Without the
-			' all-exchanges option, the NYSE is always used.
+			' all-exchanges option, the common (US) index is always used.
 			nExchanges = CType(CInt(mafParamValue(0)), CIndicatorLibBase.enuMarketBreadthExchange)
 			If Me.mbSmoothIt = True Then
 				nPeriods = CInt(mafParamValue(1))
 			End If
 		Else
-			nExchanges = CIndicatorLibBase.enuMarketBreadthExchange.enuNYSE
+			nExchanges = CIndicatorLibBase.enuMarketBreadthExchange.enuGlobal
 			If Me.mbSmoothIt = True Then
 				nPeriods = CInt(mafParamValue(0))
 			End If
@@ -163,6 +163,19 @@ End Class
 ''' Arms index, with a single reference line at 1.
 ''' </summary>
 Public Class CMarketBreadthARMS : Inherits CMarketBreadthBase
+
+	Public Sub New()
+		mnMarketBreadthIndicator = CIndicatorLibBase.enuMarketBreadthIndicator.enuTRIN
+		mbAllExchanges = True
+		mbSmoothIt = True
+		InitializeDescription("Market Breadth TRIN", "MB_TRIN", "Arms' trading index of the exchange, averaged over the periods.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeParameters(2, New String() {"Exchange", "Periods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod}, _
+		                     New Single() {1, 10})
+		InitializeDisplaySettings(1, New String() {"TRIN"})
+	End Sub
+
 	Public Overrides Sub PlotScale(ByVal oPlot As CSystemPlotBase, ByVal afMinIndicator() As Single, ByVal afMaxIndicator() As Single)
 		Const sPROC_NAME As String = "PlotScale"
 		Dim sBuf As String = String.Empty
@@ -186,6 +199,19 @@ End Class
 ''' Breadth measure with a fixed 0 to 100 scale and lines at 0, 50 and 100.
 ''' </summary>
 Public Class CMarketBreadth50 : Inherits CMarketBreadthBase
+
+	Public Sub New()
+		mnMarketBreadthIndicator = CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove50MA
+		mbAllExchanges = True
+		mbSmoothIt = False
+		InitializeDescription("Market Breadth Above 50-Day MA", "MB_50MA", "The percentage of the exchange's stocks above their 50-day moving average.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeParameters(1, New String() {"Exchange"}, _
+		                     New enuParamType() {enuParamType.enuParamTypeInteger}, _
+		                     New Single() {1})
+		InitializeDisplaySettings(1, New String() {"Above 50-Day MA"})
+	End Sub
+
 	Public Overrides Sub PlotScale(ByVal oPlot As CSystemPlotBase, ByVal afMinIndicator() As Single, ByVal afMaxIndicator() As Single)
 		Const sPROC_NAME As String = "PlotScale"
 		Dim sBuf As String = String.Empty
@@ -227,6 +253,19 @@ End Class
 ''' Bullish percent index, with lines at 0, 30, 50, 70 and 100.
 ''' </summary>
 Public Class CMarketBreadthBPI : Inherits CMarketBreadthBase
+
+	Public Sub New()
+		mnMarketBreadthIndicator = CIndicatorLibBase.enuMarketBreadthIndicator.enuBullishPercentIndex
+		mbAllExchanges = True
+		mbSmoothIt = False
+		InitializeDescription("Market Breadth Bullish Percent", "MB_BPI", "The bullish percent index of the exchange.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeParameters(1, New String() {"Exchange"}, _
+		                     New enuParamType() {enuParamType.enuParamTypeInteger}, _
+		                     New Single() {1})
+		InitializeDisplaySettings(1, New String() {"Bullish Percent"})
+	End Sub
+
 	Public Overrides Sub PlotScale(ByVal oPlot As CSystemPlotBase, ByVal afMinIndicator() As Single, ByVal afMaxIndicator() As Single)
 		Const sPROC_NAME As String = "PlotScale"
 		Dim sBuf As String = String.Empty

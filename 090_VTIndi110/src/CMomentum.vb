@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CMomentum
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Momentum", "MOM", "The close as a percentage of the close the periods before.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {10})
+        InitializeDisplaySettings(1, New String() {"Momentum"})
+    End Sub
+
     '=========================================================================
     ' Methods
     '=========================================================================

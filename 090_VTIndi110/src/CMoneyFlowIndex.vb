@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CMoneyFlowIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Money Flow Index", "MFI", "The share of the money flow on rising bars over the periods, from 0 to 100.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"MFI"})
+    End Sub
+
     '=========================================================================
     ' Methods
     '=========================================================================

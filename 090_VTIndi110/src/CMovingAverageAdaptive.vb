@@ -5,6 +5,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CMovingAverageAdaptive
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Adaptive Moving Average", "AMA", "Kaufman's adaptive moving average of the chosen price field (0 open, 1 high, 2 low, 3 close).")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(4, New String() {"Price Field", "Efficiency Periods", "Fast Periods", "Slow Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {3, 10, 2, 30})
+        InitializeDisplaySettings(1, New String() {"Adaptive MA"})
+    End Sub
+
     ''' <summary>
     ''' These are indices into mafParamValue. Validation and the library call both read the
     ''' parameters through them.

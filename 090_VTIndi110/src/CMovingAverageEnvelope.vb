@@ -6,6 +6,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CMovingAverageEnvelope
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Moving Average Envelope", "MAENV", "Moving averages of two price fields shifted by percentages above and below and by an offset.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(6, New String() {"High Field", "Low Field", "Periods", "Percent Above", "Percent Below", "Offset"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, 2, 20, 2, 2, 0})
+        InitializeDisplaySettings(2, New String() {"Upper Envelope", "Lower Envelope"})
+    End Sub
+
     ''' <summary>
     ''' These are indices into mafParamValue. Slots 0 and 1 each hold a price field code.
     ''' </summary>

@@ -7,6 +7,12 @@ Imports ZenveLor
 Public NotInheritable Class CNegVolIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Negative Volume Index", "NVI", "The index that moves with the close only on bars whose volume falls.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"NVI"})
+    End Sub
+
     '=========================================================================
     ' Methods
     '=========================================================================

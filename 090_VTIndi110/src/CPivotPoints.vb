@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CPivotPoints
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Pivot Points", "PIVOTS", "A zigzag through the peaks and valleys of the pivot point calculation.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {7})
+        InitializeDisplaySettings(1, New String() {"Pivots"})
+    End Sub
+
 #Region "DEFECT TRACKING"
     '***********************************************************
     '           Defect #      Date      Notes

@@ -5,6 +5,15 @@ Partial Public NotInheritable Class CPointAndFigure
     ' ** --------------------------------------------------------------------------------------
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Point and Figure", "PNF", "Point-and-figure columns of the prices on a box-number scale.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(4, New String() {"Price Type", "Box Size", "Reversal", "Box Multiplier"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
+                             New Single() {1, 1, 3, 1})
+        InitializeDisplaySettings(2, New String() {"X", "O"})
+    End Sub
+
     '*********************************************************************************************************
     '*  Review History
     '*

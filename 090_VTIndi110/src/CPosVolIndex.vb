@@ -4,6 +4,13 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CPosVolIndex
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Positive Volume Index", "PVI", "The index that moves with the close only on bars whose volume rises.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"PVI"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Dim sTrace As String = String.Empty
         Dim fPosVolIndex() As Single

@@ -5,6 +5,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CPriceEnvelopes
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Price Envelopes", "TB", "Moving averages of the highs and lows shifted up and down by a percentage.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(2, New String() {"Periods", "Percent"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+                             New Single() {20, 2})
+        InitializeDisplaySettings(2, New String() {"Upper Envelope", "Lower Envelope"})
+    End Sub
+
     ' ** --------------------------------------------------------------------------------------
     ' ** Param defs.
     ' ** --------------------------------------------------------------------------------------

@@ -8,6 +8,15 @@ Imports ZenveLor
 Public NotInheritable Class CPriceOscillator
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Price Oscillator", "PRO", "The short less the long moving average of the close.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+    InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {10, 30})
+    InitializeDisplaySettings(1, New String() {"Price Oscillator"})
+  End Sub
+
   Public Overrides Sub Plot( _
   ByVal oDP As CNSDPBase, _
   ByVal oIndicators As CIndicatorLibBase, _

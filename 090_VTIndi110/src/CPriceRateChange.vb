@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CPriceRateChange
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Price Rate of Change", "ROC", "The percent change of the close over the periods.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+    InitializeParameters(1, New String() {"Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                         New Single() {12})
+    InitializeDisplaySettings(1, New String() {"ROC"})
+  End Sub
+
   Public Overrides Sub Plot( _
   ByVal oDP As CNSDPBase, _
   ByVal oIndicators As CIndicatorLibBase, _

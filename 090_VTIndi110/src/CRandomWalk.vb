@@ -8,6 +8,15 @@ Imports ZenveLor
 Public NotInheritable Class CRandomWalk
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Random Walk Index", "RWI", "Poulos' random walk index of the highs and of the lows.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+    InitializeParameters(2, New String() {"Min Periods", "Max Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {2, 20})
+    InitializeDisplaySettings(2, New String() {"RWI High", "RWI Low"})
+  End Sub
+
   ''' <summary>
   ''' These are indexes into mafParamValue.
   ''' </summary>

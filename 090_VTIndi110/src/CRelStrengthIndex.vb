@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CRelStrengthIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Relative Strength Index", "RSI", "Wilder's relative strength index of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"RSI"})
+    End Sub
+
 #Region "IndicatorPlot:  Relative Strength Index"
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

@@ -8,6 +8,16 @@ Imports ZenveLor
 Public NotInheritable Class CRelativeStrength
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Relative Strength", "RS", "The closes against the closes of a reference symbol, as prices (1) or returns (2).")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(3, New String() {"Period", "Reference Symbol", "Unit"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString, enuParamType.enuParamTypeInteger}, _
+                         New Single() {20, 0, 1})
+    InitializeParametersString(1, New Integer() {1}, New String() {"$SPX"})
+    InitializeDisplaySettings(1, New String() {"Relative Strength"})
+  End Sub
+
   Private Const mnPARAM_PERIOD As Integer = 0
   Private Const mnPARAM_SYMBOL As Integer = 1
   Private Const mnPARAM_UNIT As Integer = 2

@@ -7,6 +7,15 @@ Imports ZenveLor
 Public NotInheritable Class CRelativeVolatilityIndex
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Relative Volatility Index", "RVI", "Dorsey's relative volatility index: the RSI formula on the standard deviation of the close.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+    InitializeParameters(2, New String() {"Periods", "Standard Deviation Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {14, 10})
+    InitializeDisplaySettings(1, New String() {"RVI"})
+  End Sub
+
   Public Overrides Sub Plot( _
   ByVal oDP As CNSDPBase, _
   ByVal oIndicators As CIndicatorLibBase, _

@@ -7,6 +7,12 @@ Imports ZenveLor
 Public NotInheritable Class CRunningAveragePrice
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Running Average Price", "RAP", "The running average of the closes.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"Running Average"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Dim sTrace As String = String.Empty

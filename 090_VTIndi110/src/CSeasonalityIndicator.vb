@@ -7,6 +7,12 @@ Imports ZenveLor
 Public NotInheritable Class CSeasonalityIndicator
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Seasonality", "SEAFUT", "Each bar's date on the symbol's yearly seasonal profile.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"Seasonality"})
+    End Sub
+
     Public Const FLT_FLOOR As Single = -1.0E+38
     Public Const FLT_CEILING As Single = 1.0E+38
 

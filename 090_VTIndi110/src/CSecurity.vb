@@ -178,7 +178,7 @@ Public Class CSecurity
     ''' sweep there. Flags not yet reached keep their previous values, and mbInitialized stays
     ''' False.
     ''' </summary>
-    Friend Sub Initialize()
+    Public Sub Initialize()
 
         Dim abKey(127) As Byte
         Dim i As Integer
@@ -826,7 +826,7 @@ Public Class CSecurity
     ''' onto the thread that owns gfrmThreadSynch, so event handlers always run on that thread.
     ''' Invoke blocks the caller until the nested call has finished.
     ''' </summary>
-    Friend Sub SystemsAuthorization(ByVal oLibrary As CLibraryBase, ByVal nLibraryID As Integer, ByVal sSysFile As String)
+    Public Sub SystemsAuthorization(ByVal oLibrary As CLibraryBase, ByVal nLibraryID As Integer, ByVal sSysFile As String)
 
         Dim sName As String
 
@@ -883,7 +883,7 @@ Public Class CSecurity
     ''' Read from the licence file on every access and never cached. Uses section KEYS_LNG, key "1".
     ''' A missing entry gives "0" and so returns 0.
     ''' </summary>
-    Friend ReadOnly Property CustomerNumber() As Integer
+    Public ReadOnly Property CustomerNumber() As Integer
         Get
             Dim sValue As String
             sValue = CIni.LoadStringFromIni(msPath, "KEYS_LNG", "1", "0")
@@ -901,7 +901,7 @@ Public Class CSecurity
     ''' Uses section KEYS_STR, key "2", read fresh each time. Returns an empty string when the entry
     ''' is missing.
     ''' </summary>
-    Friend ReadOnly Property UserName() As String
+    Public ReadOnly Property UserName() As String
         Get
             UserName = CIni.LoadStringFromIni(msPath, "KEYS_STR", "2", "")
         End Get
@@ -911,7 +911,7 @@ Public Class CSecurity
     ''' Uses key "1" in the same KEYS_STR section as UserName. Returns an empty string when the
     ''' entry is missing.
     ''' </summary>
-    Friend ReadOnly Property Company() As String
+    Public ReadOnly Property Company() As String
         Get
             Company = CIni.LoadStringFromIni(msPath, "KEYS_STR", "1", "")
         End Get
@@ -920,68 +920,68 @@ Public Class CSecurity
     ''' <summary>
     ''' Flowchart editing depends only on the StrategyBuilder answer.
     ''' </summary>
-    Friend Function AuthorizedEditFlowchart() As Boolean
+    Public Function AuthorizedEditFlowchart() As Boolean
         AuthorizedEditFlowchart = mbAuthorizedStrategyBuilder
     End Function
 
-    Friend Function AuthorizedRunAdvancedStrategies() As Boolean
+    Public Function AuthorizedRunAdvancedStrategies() As Boolean
         ' Any ARM3 or ARM4 licence, for any symbol class, also opens advanced strategies.
         AuthorizedRunAdvancedStrategies = mbAuthorizedStrategyBuilder Or mbAuthorizedARM3Stocks Or mbAuthorizedARM3Futures Or mbAuthorizedARM3Funds Or mbAuthorizedARM4Stocks Or mbAuthorizedARM4Futures Or mbAuthorizedARM4Funds
     End Function
 
-    Friend Function AuthorizedPatterns() As Boolean
+    Public Function AuthorizedPatterns() As Boolean
         AuthorizedPatterns = mbAuthorizedPatterns
     End Function
 
-    Friend Function AuthorizedCPRM3() As Boolean
+    Public Function AuthorizedCPRM3() As Boolean
         AuthorizedCPRM3 = mbAuthorizedCPRM3
     End Function
 
-    Friend Function AuthorizedCPRM4() As Boolean
+    Public Function AuthorizedCPRM4() As Boolean
         AuthorizedCPRM4 = mbAuthorizedCPRM4
     End Function
 
-    Friend Function AuthorizedCPRM5() As Boolean
+    Public Function AuthorizedCPRM5() As Boolean
         AuthorizedCPRM5 = mbAuthorizedCPRM5
     End Function
 
-    Friend Function AuthorizedAdvancedCycleTrader() As Boolean
+    Public Function AuthorizedAdvancedCycleTrader() As Boolean
         AuthorizedAdvancedCycleTrader = mbAuthorizedAdvancedCycleTrader
     End Function
 
-    Friend Function AuthorizedARM2Stocks() As Boolean
+    Public Function AuthorizedARM2Stocks() As Boolean
         AuthorizedARM2Stocks = mbAuthorizedARM2Stocks
     End Function
 
-    Friend Function AuthorizedARM2Futures() As Boolean
+    Public Function AuthorizedARM2Futures() As Boolean
         AuthorizedARM2Futures = mbAuthorizedARM2Futures
     End Function
 
-    Friend Function AuthorizedARM2Funds() As Boolean
+    Public Function AuthorizedARM2Funds() As Boolean
         AuthorizedARM2Funds = mbAuthorizedARM2Funds
     End Function
 
-    Friend Function AuthorizedARM3Stocks() As Boolean
+    Public Function AuthorizedARM3Stocks() As Boolean
         AuthorizedARM3Stocks = mbAuthorizedARM3Stocks
     End Function
 
-    Friend Function AuthorizedARM3Futures() As Boolean
+    Public Function AuthorizedARM3Futures() As Boolean
         AuthorizedARM3Futures = mbAuthorizedARM3Futures
     End Function
 
-    Friend Function AuthorizedARM3Funds() As Boolean
+    Public Function AuthorizedARM3Funds() As Boolean
         AuthorizedARM3Funds = mbAuthorizedARM3Funds
     End Function
 
-    Friend Function AuthorizedARM4Stocks() As Boolean
+    Public Function AuthorizedARM4Stocks() As Boolean
         AuthorizedARM4Stocks = mbAuthorizedARM4Stocks
     End Function
 
-    Friend Function AuthorizedARM4Futures() As Boolean
+    Public Function AuthorizedARM4Futures() As Boolean
         AuthorizedARM4Futures = mbAuthorizedARM4Futures
     End Function
 
-    Friend Function AuthorizedARM4Funds() As Boolean
+    Public Function AuthorizedARM4Funds() As Boolean
         AuthorizedARM4Funds = mbAuthorizedARM4Funds
     End Function
 
@@ -991,7 +991,7 @@ Public Class CSecurity
     ''' value not listed returns False. Reads goSecurity rather than Me, so the result comes from
     ''' that instance whichever object this is called on.
     ''' </summary>
-    Friend Function AuthorizedARM2(ByVal nSymbolType As enuSymbolType) As Boolean
+    Public Function AuthorizedARM2(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM2Stocks
@@ -1025,7 +1025,7 @@ Public Class CSecurity
     ''' <summary>
     ''' Same mapping as AuthorizedARM2, applied to the ARM3 flags.
     ''' </summary>
-    Friend Function AuthorizedARM3(ByVal nSymbolType As enuSymbolType) As Boolean
+    Public Function AuthorizedARM3(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM3Stocks
@@ -1059,7 +1059,7 @@ Public Class CSecurity
     ''' <summary>
     ''' Same mapping again, applied to the ARM4 flags.
     ''' </summary>
-    Friend Function AuthorizedARM4(ByVal nSymbolType As enuSymbolType) As Boolean
+    Public Function AuthorizedARM4(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.enuSymbolTypeStock
                 Return goSecurity.AuthorizedARM4Stocks
@@ -1094,7 +1094,7 @@ Public Class CSecurity
     ''' Futures profiles need the Futures licence. RealtimeDatafeed and Tradestation modes need RT.
     ''' Both conditions apply together, so a Futures profile on a realtime feed needs both licences.
     ''' </summary>
-    Friend Function AuthorizedProfile(ByVal nProfileType As enuProfileType, ByVal nProfileMode As enuProfileMode) As Boolean
+    Public Function AuthorizedProfile(ByVal nProfileType As enuProfileType, ByVal nProfileMode As enuProfileMode) As Boolean
         If nProfileType = enuProfileType.enuFutures Then
             If Me.AuthorizedFutures = False Then
                 Return False
@@ -1115,186 +1115,186 @@ Public Class CSecurity
         Return True
     End Function
 
-    Friend Function AuthorizedFutures() As Boolean
+    Public Function AuthorizedFutures() As Boolean
         AuthorizedFutures = mbAuthorizedFutures
     End Function
 
-    Friend Function AuthorizedRT() As Boolean
+    Public Function AuthorizedRT() As Boolean
         AuthorizedRT = mbAuthorizedRT
     End Function
 
-    Friend Function AuthorizedPRO() As Boolean
+    Public Function AuthorizedPRO() As Boolean
         AuthorizedPRO = mbAuthorizedPRO
     End Function
 
-    Friend Function AuthorizedGXTrader() As Boolean
+    Public Function AuthorizedGXTrader() As Boolean
         AuthorizedGXTrader = mbAuthorizedGXTrader
     End Function
 
-    Friend Function AuthorizedDalveDex() As Boolean
+    Public Function AuthorizedDalveDex() As Boolean
         AuthorizedDalveDex = mbAuthorizedDalveDex
     End Function
 
-    Friend Function AuthorizedGroupTrader() As Boolean
+    Public Function AuthorizedGroupTrader() As Boolean
         AuthorizedGroupTrader = mbAuthorizedGroupTrader
     End Function
 
-    Friend Function AuthorizedGroupTrader3() As Boolean
+    Public Function AuthorizedGroupTrader3() As Boolean
         AuthorizedGroupTrader3 = mbAuthorizedGroupTrader3
     End Function
 
-    Friend Function AuthorizedBrokerage() As Boolean
+    Public Function AuthorizedBrokerage() As Boolean
         AuthorizedBrokerage = mbAuthorizedBrokerage
     End Function
 
-    Friend Function AuthorizedFuturesTradeCalculator() As Boolean
+    Public Function AuthorizedFuturesTradeCalculator() As Boolean
         AuthorizedFuturesTradeCalculator = mbAuthorizedFuturesTradeCalculator
     End Function
 
-    Friend Function AuthorizedMVX15() As Boolean
+    Public Function AuthorizedMVX15() As Boolean
         AuthorizedMVX15 = mbAuthorizedMVX15
     End Function
 
-    Friend Function AuthorizedTradeScope() As Boolean
+    Public Function AuthorizedTradeScope() As Boolean
         AuthorizedTradeScope = mbAuthorizedTradeScope
     End Function
 
-    Friend Function AuthorizedTradeScope2() As Boolean
+    Public Function AuthorizedTradeScope2() As Boolean
         AuthorizedTradeScope2 = mbAuthorizedTradeScope2
     End Function
 
-    Friend Function AuthorizedTradeOnAdvancedChartTypes() As Boolean
+    Public Function AuthorizedTradeOnAdvancedChartTypes() As Boolean
         AuthorizedTradeOnAdvancedChartTypes = mbAuthorizedTradeOnAdvancedChartTypes
     End Function
 
-    Friend Function AuthorizedTradeProcessorClient() As Boolean
+    Public Function AuthorizedTradeProcessorClient() As Boolean
         Return mbAuthorizedTradeProcessorClient
     End Function
 
-    Friend Function AuthorizedTradeProcessorServer() As Boolean
+    Public Function AuthorizedTradeProcessorServer() As Boolean
         Return mbAuthorizedTradeProcessorServer
     End Function
 
-    Friend Function AuthorizedEliteTrader() As Boolean
+    Public Function AuthorizedEliteTrader() As Boolean
         AuthorizedEliteTrader = mbAuthorizedEliteTrader
     End Function
 
-    Friend Function AuthorizedETFTrader() As Boolean
+    Public Function AuthorizedETFTrader() As Boolean
         AuthorizedETFTrader = mbAuthorizedETFrader
     End Function
 
-    Friend Function AuthorizedFOLIOfn() As Boolean
+    Public Function AuthorizedFOLIOfn() As Boolean
         Return mbAuthorizedFOLIOfn
     End Function
 
-    Friend Function AuthorizedFulcrum() As Boolean
+    Public Function AuthorizedFulcrum() As Boolean
         Return mbAuthorizedFulcrum
     End Function
 
-    Friend Function AuthorizedFulcrumBlock() As Boolean
+    Public Function AuthorizedFulcrumBlock() As Boolean
         Return mbAuthorizedFulcrumBlock
     End Function
 
-    Friend Function AuthorizedNSP31() As Boolean
+    Public Function AuthorizedNSP31() As Boolean
         Return mbAuthorizedNSP31
     End Function
 
-    Friend Function AuthorizedNSP33() As Boolean
+    Public Function AuthorizedNSP33() As Boolean
         Return mbAuthorizedNSP33
     End Function
 
-    Friend Function AuthorizedNSP35() As Boolean
+    Public Function AuthorizedNSP35() As Boolean
         Return mbAuthorizedNSP35
     End Function
 
-    Friend Function AuthorizedNSP41() As Boolean
+    Public Function AuthorizedNSP41() As Boolean
         Return mbAuthorizedNSP41
     End Function
 
-    Friend Function AuthorizedHotStrategyFinder() As Boolean
+    Public Function AuthorizedHotStrategyFinder() As Boolean
         Return mbAuthorizedHotStrategyFinder
     End Function
 
-    Friend Function AuthorizedSeasonality() As Boolean
+    Public Function AuthorizedSeasonality() As Boolean
         Return mbAuthorizedSeasonality
     End Function
 
-    Friend Function AuthorizedSeasonality2() As Boolean
+    Public Function AuthorizedSeasonality2() As Boolean
         Return mbAuthorizedSeasonality2
     End Function
 
-    Friend Function AuthorizedRTM7() As Boolean
+    Public Function AuthorizedRTM7() As Boolean
         Return mbAuthorizedRTM7
     End Function
 
-    Friend Function AuthorizedRTX3() As Boolean
+    Public Function AuthorizedRTX3() As Boolean
         Return mbAuthorizedRTX3
     End Function
 
-    Friend Function AuthorizedXLS19() As Boolean
+    Public Function AuthorizedXLS19() As Boolean
         Return mbAuthorizedXLS19
     End Function
 
-    Friend Function AuthorizedStrategyWizard3() As Boolean
+    Public Function AuthorizedStrategyWizard3() As Boolean
         Return mbAuthorizedStrategyWizard3
     End Function
 
-    Friend Function AuthorizedMoneyZone() As Boolean
+    Public Function AuthorizedMoneyZone() As Boolean
         Return mbAuthorizedMoneyZone
     End Function
 
-    Friend Function AuthorizedMoneyZone2() As Boolean
+    Public Function AuthorizedMoneyZone2() As Boolean
         Return mbAuthorizedMoneyZone2
     End Function
 
-    Friend Function AuthorizedPrivoTra() As Boolean
+    Public Function AuthorizedPrivoTra() As Boolean
         Return mbAuthorizedPrivoTra
     End Function
 
-    Friend Function AuthorizedTradeEqualizer() As Boolean
+    Public Function AuthorizedTradeEqualizer() As Boolean
         Return mbAuthorizedTradeEqualizer
     End Function
 
-    Friend Function AuthorizedOptionsModule() As Boolean
+    Public Function AuthorizedOptionsModule() As Boolean
         Return mbAuthorizedOptionsModule
     End Function
 
-    Friend Function AuthorizedOptionsModule2() As Boolean
+    Public Function AuthorizedOptionsModule2() As Boolean
         Return mbAuthorizedOptionsModule2
     End Function
 
-    Friend Function AuthorizedOptionsModule3() As Boolean
+    Public Function AuthorizedOptionsModule3() As Boolean
         Return mbAuthorizedOptionsModule3
     End Function
 
-    Friend Function AuthorizedOptionsModule4() As Boolean
+    Public Function AuthorizedOptionsModule4() As Boolean
         Return mbAuthorizedOptionsModule4
     End Function
 
-    Friend Function AuthorizedDalrizaInternal() As Boolean
+    Public Function AuthorizedDalrizaInternal() As Boolean
         Return mbAuthorizedDalrizaInternal
     End Function
 
-    Friend Function AuthorizedDynamicTarget() As Boolean
+    Public Function AuthorizedDynamicTarget() As Boolean
         Return mbAuthorizedDynamicTarget
     End Function
 
-    Friend Function AuthorizedPairTrader() As Boolean
+    Public Function AuthorizedPairTrader() As Boolean
         Return mbAuthorizedPairTrader
     End Function
 
-    Friend Function AuthorizedProfitView() As Boolean
+    Public Function AuthorizedProfitView() As Boolean
         Return mbAuthorizedProfitView
     End Function
 
-    Friend Function AuthorizedRecurring() As Boolean
+    Public Function AuthorizedRecurring() As Boolean
         Return mbAuthorizedRecurring
     End Function
 
     ''' <summary>
     ''' Backed by the AuthorizeXPress answer.
     ''' </summary>
-    Friend Function OTXpress() As Boolean
+    Public Function OTXpress() As Boolean
         OTXpress = mbOTXpress
     End Function
 
@@ -1303,7 +1303,7 @@ Public Class CSecurity
     ''' last branch throws NullReferenceException. An ID past the highest one requested so far
     ''' throws IndexOutOfRangeException.
     ''' </summary>
-    Friend Function AuthorizedSystem(ByVal nLibraryID As Integer) As Boolean
+    Public Function AuthorizedSystem(ByVal nLibraryID As Integer) As Boolean
         ' 199 has no slot of its own; any ARM2 licence grants it.
         If nLibraryID = 199 Then
             AuthorizedSystem = Me.AuthorizedARM2Stocks Or Me.AuthorizedARM2Futures Or Me.AuthorizedARM2Funds

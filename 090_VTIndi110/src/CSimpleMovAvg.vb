@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CSimpleMovAvg
        Inherits CIndicatorBase
 
+	Public Sub New()
+		InitializeDescription("Simple Moving Average", "SMA", "Simple moving average of the close.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeParameters(1, New String() {"Periods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypePeriod}, _
+		                     New Single() {20})
+		InitializeDisplaySettings(1, New String() {"SMA"})
+	End Sub
+
 	Public Overrides Sub Plot( _
 	ByVal oDP As CNSDPBase, _
 	ByVal oIndicators As CIndicatorLibBase, _

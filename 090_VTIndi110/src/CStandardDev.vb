@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CStandardDev
        Inherits CIndicatorBase
 
+	Public Sub New()
+		InitializeDescription("Standard Deviation", "STD", "The standard deviation of the close over the periods.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeParameters(1, New String() {"Periods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypePeriod}, _
+		                     New Single() {20})
+		InitializeDisplaySettings(1, New String() {"Standard Deviation"})
+	End Sub
+
 	Public Overrides Sub Plot( _
 	ByVal oDP As CNSDPBase, _
 	ByVal oIndicators As CIndicatorLibBase, _

@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CStandardErrorBands
        Inherits CIndicatorBase
 
+	Public Sub New()
+		InitializeDescription("Standard Error Bands", "SEB", "Bands two standard errors around the linear regression curve of the chosen price field, smoothed and displaced.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+		InitializeParameters(4, New String() {"Price Field", "Regression Periods", "Smoothing Periods", "Displacement"}, _
+		                     New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger}, _
+		                     New Single() {3, 21, 3, 0})
+		InitializeDisplaySettings(3, New String() {"Top Band", "Middle Band", "Bottom Band"})
+	End Sub
+
 	''' <summary>
 	''' Indexes into mafParamValue. The plotting code relies on this order.
 	''' </summary>

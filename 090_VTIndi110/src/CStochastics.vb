@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CStochastics
        Inherits CIndicatorBase
 
+	Public Sub New()
+		InitializeDescription("Stochastics", "STO", "%K, where the close lies in the range of the K periods, slowed, and its average %D.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+		InitializeParameters(3, New String() {"KPeriods", "KSPeriods", "DPeriods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+		                     New Single() {14, 3, 3})
+		InitializeDisplaySettings(2, New String() {"%K", "%D"})
+	End Sub
+
 	Public Overrides Sub Plot( _
 	ByVal oDP As CNSDPBase, _
 	ByVal oIndicators As CIndicatorLibBase, _

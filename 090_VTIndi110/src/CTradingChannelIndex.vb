@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CTradingChannelIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Trading Channel Index", "TRCI", "The trading channel index of the short and long periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {9, 20})
+        InitializeDisplaySettings(1, New String() {"Trading Channel Index"})
+    End Sub
+
     ''' <summary>
     ''' Plot the indicator
     ''' </summary>

@@ -9,6 +9,12 @@ Imports ZenveLor
 Public NotInheritable Class CTradingRange
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Trading Range", "TRA", "The high-low range of each bar.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"Trading Range"})
+    End Sub
+
     ''' <summary>
     ''' Test for valid parameters
     ''' </summary>

@@ -9,6 +9,12 @@ Imports ZenveLor
 Public NotInheritable Class CTradingRangeToClose
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Trading Range to Close", "TRC", "The bar's range as a share of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeDisplaySettings(1, New String() {"Range to Close"})
+    End Sub
+
     ''' <summary>
     ''' Test for valid parameters
     ''' </summary>

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CTrendIntensityIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Trend Intensity Index", "TRII", "The share of the closes above their major-period average among the minor periods, from 0 to 100.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Major Periods", "Minor Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {60, 30})
+        InitializeDisplaySettings(1, New String() {"Trend Intensity"})
+    End Sub
+
     ''' <summary>
     ''' Plot the indicator
     ''' </summary>

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CTriangularMovingAverage
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Triangular Moving Average", "TMA", "A simple moving average of a simple moving average of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"TMA"})
+    End Sub
+
     ''' <summary>
     ''' Plot the indicator
     ''' </summary>

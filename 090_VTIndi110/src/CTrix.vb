@@ -9,6 +9,15 @@ Imports ZenveLor
 Public NotInheritable Class CTrix
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("TRIX", "TRIX", "The one-bar percent change of the triple exponential average of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {15})
+        InitializeDisplaySettings(1, New String() {"TRIX"})
+    End Sub
+
     Private mnChartZone As enuPCDChartZone
 
     ''' <summary>

@@ -8,30 +8,13 @@ Imports ZenveLor
 Public NotInheritable Class CVolOsc
     Inherits CIndicatorBase
 
-    Sub New()
-
-        ReDim msaParamDesc(1)
-        ReDim mafParamValue(1)
-
-        '-- General
-        msShortName = "VO"
-        msFullName = "Volume Oscillator"
-
-        '-- Params
-        'Param 0
-        msaParamDesc(0) = "Short Periods"
-        mafParamValue(0) = 10
-
-        'Param 1
-        msaParamDesc(1) = "Long Periods"
-        mafParamValue(1) = 30
-
-        '-- General
-        mbOverlayPlot = False
-        mbPlotAsIndicator = True
-
-        mnGlobalMinRecsReq = 5
-
+    Public Sub New()
+        InitializeDescription("Volume Oscillator", "VO", "The short less the long simple moving average of the volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {10, 30})
+        InitializeDisplaySettings(1, New String() {"Volume Oscillator"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

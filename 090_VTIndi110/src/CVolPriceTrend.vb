@@ -7,27 +7,13 @@ Imports ZenveLor
 Public NotInheritable Class CVolPriceTrend
     Inherits CIndicatorBase
 
-    Sub New()
-
-        ReDim msaParamDesc(0)
-        ReDim mafParamValue(0)
-
-        '-- General
-        msShortName = "VPT"
-        msFullName = "Volume Price Trend"
-
-        '-- Params
-        'Param 0
-        msaParamDesc(0) = "Periods"
-        ' The default of 5 sits above the minimum of 2 enforced in ValidParameters.
-        mafParamValue(0) = 5
-
-        '-- General
-        mbOverlayPlot = False
-        mbPlotAsIndicator = True
-
-        mnGlobalMinRecsReq = 2
-
+    Public Sub New()
+        InitializeDescription("Volume Price Trend", "VPT", "Volume times the close's fractional change, summed over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeAccumulation)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {5})
+        InitializeDisplaySettings(1, New String() {"Volume Price Trend"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

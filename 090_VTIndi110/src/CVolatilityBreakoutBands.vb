@@ -7,30 +7,13 @@ Imports ZenveLor
 Public NotInheritable Class CVolatilityBreakoutBands
     Inherits CIndicatorBase
 
-    Sub New()
-
-        ReDim msaParamDesc(1)
-        ReDim mafParamValue(1)
-
-        '-- General
-        msShortName = "VOBB"
-        msFullName = "Volatility Breakout Bands"
-
-        '-- Params
-        'Param 0
-        msaParamDesc(0) = "ATR Periods"
-        mafParamValue(0) = 20
-
-        'Param 1
-        msaParamDesc(1) = "Range (0 to 100)"
-        mafParamValue(1) = 2
-
-        '-- General
-        mbOverlayPlot = True
-        mbPlotAsIndicator = False
-
-        mnGlobalMinRecsReq = 2
-
+    Public Sub New()
+        InitializeDescription("Volatility Breakout Bands", "VOBB", "Bands above and below the price at the given share of the average true range.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(2, New String() {"ATR Periods", "Range (0 to 100)"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+                             New Single() {20, 2})
+        InitializeDisplaySettings(2, New String() {"Upper Band", "Lower Band"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

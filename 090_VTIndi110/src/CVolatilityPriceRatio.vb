@@ -8,30 +8,13 @@ Imports ZenveLor
 Public NotInheritable Class CVolatilityPriceRatio
     Inherits CIndicatorBase
 
-    Sub New()
-
-        ReDim msaParamDesc(1)
-        ReDim mafParamValue(1)
-
-        '-- General
-        msShortName = "VPR"
-        msFullName = "Volatility Price Ratio"
-
-        '-- Params
-        'Param 0
-        msaParamDesc(0) = "Volatility Periods"
-        mafParamValue(0) = 20
-
-        'Param 1
-        msaParamDesc(1) = "Indicator Smoothing"
-        mafParamValue(1) = 10
-
-        '-- General
-        mbOverlayPlot = True
-        mbPlotAsIndicator = False
-
-        mnGlobalMinRecsReq = 2
-
+    Public Sub New()
+        InitializeDescription("Volatility Price Ratio", "VPR", "The ratio of volatility to price, smoothed.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(2, New String() {"Volatility Periods", "Indicator Smoothing"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {20, 10})
+        InitializeDisplaySettings(1, New String() {"Volatility Price Ratio"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

@@ -8,26 +8,13 @@ Imports ZenveLor
 Public NotInheritable Class CVolatilityRatio
     Inherits CIndicatorBase
 
-    Sub New()
-
-        ReDim msaParamDesc(0)
-        ReDim mafParamValue(0)
-
-        '-- General
-        msShortName = "VOR"
-        msFullName = "Volatility Ratio"
-
-        '-- Params
-        'Param 0
-        msaParamDesc(0) = "Volatility Periods"
-        mafParamValue(0) = 20
-
-        '-- General
-        mbOverlayPlot = True
-        mbPlotAsIndicator = False
-
-        mnGlobalMinRecsReq = 2
-
+    Public Sub New()
+        InitializeDescription("Volatility Ratio", "VOR", "The bar's true range against the true range of the volatility periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(1, New String() {"Volatility Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"Volatility Ratio"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

@@ -7,16 +7,10 @@ Imports ZenveLor
 Public NotInheritable Class CVolume
     Inherits CIndicatorBase
 
-    Sub New()
-
-        '-- General
-        msShortName = "VOL"
-        msFullName = "Volume"
-
-        '-- General
-        mbOverlayPlot = False
-        mbPlotAsIndicator = False
-
+    Public Sub New()
+        InitializeDescription("Volume", "VOL", "The volume bars.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeVolumeBased)
+        InitializeDisplaySettings(1, New String() {"Volume"})
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)

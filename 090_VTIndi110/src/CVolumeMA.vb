@@ -2,6 +2,16 @@ Imports ZenveLor
 
 Public NotInheritable Class CVolumeMA
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Volume Moving Average", "VOLMA", "A simple moving average of the volume.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeVolumeBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"Volume MA"})
+    End Sub
+
     Const mnPARAM_PERIODS = 0
 
     ''' <summary>

@@ -3,6 +3,16 @@ Imports ZenveLor
 
 Public NotInheritable Class CVolumeROC
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Volume Rate of Change", "VROC", "The percent change of the volume over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {12})
+        InitializeDisplaySettings(1, New String() {"Volume ROC"})
+    End Sub
+
     Const mnPARAM_PERIODS = 0
 
     ''' <summary>

@@ -4,6 +4,11 @@ Imports VelnoMex
 Public NotInheritable Class CVotedSignalsInd
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Voted Signals", "VOTED", "The strategy's voted long and short signals on the price chart.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+    End Sub
+
     ''' <summary>
     ''' Never supplies filter data: it always returns False and leaves both arrays and
     ''' bSeperateArrays as the caller passed them.

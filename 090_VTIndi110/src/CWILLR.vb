@@ -8,6 +8,16 @@ Imports VelnoMex
 ''' </summary>
 Public NotInheritable Class CWILLR
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Williams %R", "WILR", "Where the close lies in the high-low range of the periods, from -100 to 0.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"%R"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Const CSUBNAME As String = "CWILLR.Plot"
         Dim sProcName As String = String.Empty

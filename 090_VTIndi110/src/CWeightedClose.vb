@@ -4,6 +4,12 @@ Imports ZenveLor
 Public NotInheritable Class CWeightedClose
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Weighted Close", "WCLOSE", "(high + low + 2 * close) / 4.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeDisplaySettings(1, New String() {"Weighted Close"})
+    End Sub
+
     ' NO PARAMETERS
 
 

@@ -4,6 +4,15 @@ Imports ZenveLor
 Public NotInheritable Class CWeightedMovAvg
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Weighted Moving Average", "WMA", "Linearly weighted moving average of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"WMA"})
+    End Sub
+
     ''' <summary>
     ''' Calculates a weighted moving average of closes and draws it over price, recalculating on
     ''' every plot. There is no record-count check here, so an empty or short series goes straight

@@ -4,6 +4,15 @@ Imports ZenveLor
 Public NotInheritable Class CWildersVolatility
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Wilders Volatility", "ATR", "Wilder's average true range.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"ATR"})
+    End Sub
+
     ''' <summary>
     ''' Calculates from high, low and close and plots in its own auto-scaled window over indices 0
     ''' to NumRec - 1. No record-count check precedes the calculation.

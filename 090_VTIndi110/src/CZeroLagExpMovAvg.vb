@@ -7,6 +7,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CZeroLagExpMovAvg
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Zero Lag Exponential Moving Average", "ZMA", "Exponential moving average of the close corrected for its lag.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {20})
+        InitializeDisplaySettings(1, New String() {"ZMA"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
         Const CSUBNAME As String = "CZeroLagExpMovAvg.Plot"
         Dim sProcName As String = String.Empty

@@ -115,6 +115,12 @@ Public NotInheritable Class COnBalanceVolume
 
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("On Balance Volume", "OBV", "The running sum of the volume of up closes less that of down closes.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeAccumulation)
+        InitializeDisplaySettings(1, New String() {"OBV"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sExceptionInfo As String = String.Empty
@@ -182,6 +188,12 @@ Public NotInheritable Class COpenPrice
 
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Open", "OPEN", "The opening prices.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeDisplaySettings(1, New String() {"Open"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sExceptionInfo As String = String.Empty
@@ -242,6 +254,15 @@ End Class
 Public NotInheritable Class CParabolicSAR
 
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Parabolic SAR", "SAR", "Wilder's parabolic stop and reverse.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeParameters(2, New String() {"Step", "Maximum"}, _
+                             New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
+                             New Single() {0.02, 0.2})
+        InitializeDisplaySettings(2, New String() {"SAR Long", "SAR Short"})
+    End Sub
 
     Const mnSAR_PARAM_STEP As Integer = 0
     Const mnSAR_PARAM_MAX As Integer = 1
@@ -407,6 +428,15 @@ End Class
 Public NotInheritable Class CPercVolOscillator
 
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Percentage Volume Oscillator", "PCTVOL", "The short less the long moving average of the volume, as a percentage of the long.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {12, 26})
+        InitializeDisplaySettings(1, New String() {"PVO"})
+    End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 

@@ -6,6 +6,15 @@ Imports ZenveLor
 
 Public NotInheritable Class CLowestLow
   Inherits CIndicatorBase
+
+  Public Sub New()
+    InitializeDescription("Lowest Low", "LLV", "The lowest low of the periods.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeParameters(1, New String() {"Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                         New Single() {20})
+    InitializeDisplaySettings(1, New String() {"Lowest Low"})
+  End Sub
   
   Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
     Dim sNativeExceptionInfo As String = String.Empty
@@ -51,6 +60,12 @@ End Class
 Public NotInheritable Class CLowPrice
   Inherits CIndicatorBase
 
+  Public Sub New()
+    InitializeDescription("Low", "LOW", "The low prices.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+    InitializeDisplaySettings(1, New String() {"Low"})
+  End Sub
+
   Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
     Dim sNativeExceptionInfo As String = String.Empty
     Try
@@ -90,6 +105,15 @@ End Class
 
 Public NotInheritable Class CMACD
   Inherits CIndicatorBase
+
+  Public Sub New()
+    InitializeDescription("MACD", "MACD", "The short less the long exponential average of the close, with its 9-bar average as signal.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+    InitializeParameters(2, New String() {"Short Periods", "Long Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {12, 26})
+    InitializeDisplaySettings(2, New String() {"MACD", "Signal"})
+  End Sub
 
   Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
     Dim sNativeExceptionInfo As String = String.Empty
@@ -152,6 +176,15 @@ End Class
 
 Public NotInheritable Class CMACDHistogram
   Inherits CIndicatorBase
+
+  Public Sub New()
+    InitializeDescription("MACD Histogram", "MACD_HIST", "The MACD less its trigger line.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+    InitializeParameters(3, New String() {"Short Periods", "Long Periods", "Trigger Line Periods"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {12, 26, 9})
+    InitializeDisplaySettings(1, New String() {"MACD Histogram"})
+  End Sub
   
   Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
     Dim sNativeExceptionInfo As String = String.Empty
@@ -210,6 +243,15 @@ End Class
 
 Public NotInheritable Class CMACrossoverCount
   Inherits CIndicatorBase
+
+  Public Sub New()
+    InitializeDescription("Moving Average Crossover Count", "MACC", "The number of times the close crossed its moving average over the lookback.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(2, New String() {"Periods", "Lookback"}, _
+                         New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                         New Single() {20, 50})
+    InitializeDisplaySettings(1, New String() {"Crossovers"})
+  End Sub
   
   Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
     Dim sNativeExceptionInfo As String = String.Empty
@@ -276,6 +318,18 @@ End Class
 
 Public Class CMarketBreadth150
   Inherits CMarketBreadthBase
+
+  Public Sub New()
+    mnMarketBreadthIndicator = CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove150MA
+    mbAllExchanges = True
+    mbSmoothIt = False
+    InitializeDescription("Market Breadth Above 150-Day MA", "MB_150MA", "The percentage of the exchange's stocks above their 150-day moving average.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(1, New String() {"Exchange"}, _
+                         New enuParamType() {enuParamType.enuParamTypeInteger}, _
+                         New Single() {1})
+    InitializeDisplaySettings(1, New String() {"Above 150-Day MA"})
+  End Sub
   
   Public Overrides Sub PlotScale(ByVal oPlot As CSystemPlotBase, ByVal afMinIndicator() As Single, ByVal afMaxIndicator() As Single)
     Dim sNativeExceptionInfo As String = String.Empty
@@ -309,6 +363,18 @@ End Class
 
 Public Class CMarketBreadth200
   Inherits CMarketBreadthBase
+
+  Public Sub New()
+    mnMarketBreadthIndicator = CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove200MA
+    mbAllExchanges = True
+    mbSmoothIt = False
+    InitializeDescription("Market Breadth Above 200-Day MA", "MB_200MA", "The percentage of the exchange's stocks above their 200-day moving average.")
+    InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+    InitializeParameters(1, New String() {"Exchange"}, _
+                         New enuParamType() {enuParamType.enuParamTypeInteger}, _
+                         New Single() {1})
+    InitializeDisplaySettings(1, New String() {"Above 200-Day MA"})
+  End Sub
   
   Public Overrides Sub PlotScale(ByVal oPlot As CSystemPlotBase, ByVal afMinIndicator() As Single, ByVal afMaxIndicator() As Single)
     Dim sNativeExceptionInfo As String = String.Empty

@@ -11,6 +11,15 @@ Imports ZenveLor
 Public NotInheritable Class CCommoditySelectionIndex
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Commodity Selection Index", "CSI", "Wilder's commodity selection index: ADX times average true range, scaled by margin and commission.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(2, New String() {"Periods", "Commission"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+                             New Single() {14, 0})
+        InitializeDisplaySettings(1, New String() {"CSI"})
+    End Sub
+
     '*********************************************************************************************************************************
     '   Indicator Factors
     '*********************************************************************************************************************************
@@ -200,6 +209,16 @@ End Class
 ''' <remarks></remarks>
 Public NotInheritable Class CCorrelation
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Correlation", "CORR", "Correlation of the closes with the closes of a reference symbol over the period.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Period", "Reference Symbol"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString}, _
+                             New Single() {20, 0})
+        InitializeParametersString(1, New Integer() {1}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Correlation"})
+    End Sub
 
     ''' <summary>
     ''' Validate Parameters
@@ -394,6 +413,16 @@ End Class
 Public NotInheritable Class CCorrelationNormalized
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Correlation Normalized", "CORRNORM", "Correlation of the normalized closes with those of a reference symbol over the period.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"Period", "Reference Symbol"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeString}, _
+                             New Single() {20, 0})
+        InitializeParametersString(1, New Integer() {1}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Correlation"})
+    End Sub
+
     ''' <summary>
     ''' Validate Parameters
     ''' </summary>
@@ -575,6 +604,15 @@ End Class
 ''' <remarks></remarks>
 Public NotInheritable Class CCOTIndex
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("COT Index", "COT_INDEX", "Where the commercials' net long position lies in its range over the periods, from 0 to 100.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {26})
+        InitializeDisplaySettings(1, New String() {"COT Index"})
+    End Sub
 
 #Region "Class Constants"
 

@@ -6,6 +6,13 @@ Imports ZenveLor
 ''' so any settings pass validation.
 ''' </summary>
 Public NotInheritable Class CMarketFacilitationIndex : Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Market Facilitation Index", "MAFI", "The bar's range per unit of volume.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeDisplaySettings(1, New String() {"MFI"})
+	End Sub
+
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		Const sPROCEDURE_NAME As String = "ValidParameters"
 		Dim sBuf As String = String.Empty
@@ -75,6 +82,13 @@ End Class
 ''' Median price of each bar, drawn on the price scale rather than in its own pane.
 ''' </summary>
 Public NotInheritable Class CMedianPrice : Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Median Price", "MP", "(high + low) / 2.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeDisplaySettings(1, New String() {"Median Price"})
+	End Sub
+
 	Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 		Const sPROCEDURE_NAME As String = "Plot"
 		Dim sBuf As String = String.Empty
@@ -145,6 +159,16 @@ End Class
 
 ' <remarks>Developed by Donald Dorsey, the Mass Index uses the high-low range to identify trend reversals based on range expansions.</remarks>
 Public NotInheritable Class CMassIndex : Inherits CIndicatorBase
+
+	Public Sub New()
+		InitializeDescription("Mass Index", "MASSI", "The sum over the mass index periods of the ratio of two exponential averages of the high-low range.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+		InitializeParameters(2, New String() {"Moving Average Periods", "Mass Index Periods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+		                     New Single() {9, 25})
+		InitializeDisplaySettings(1, New String() {"Mass Index"})
+	End Sub
+
 	Private Const mnPARAM_MA_PERIODS As Integer = 0
 	Private Const mnPARAM_MI_PERIODS As Integer = 1
 

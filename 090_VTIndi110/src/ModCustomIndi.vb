@@ -8,6 +8,16 @@ Imports ZenveLor
 ''' </summary>
 Public NotInheritable Class CTrixMomentum
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("TRIX Momentum", "TRIX_MOM", "The one-bar change of the triple exponential average of the close.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {9})
+        InitializeDisplaySettings(1, New String() {"TRIX Momentum"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty
@@ -96,6 +106,16 @@ End Class
 ''' </summary>
 Public NotInheritable Class CVolatilityBreakout
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Volatility Breakout", "VTY_BREAK", "The median over the median periods of the close's run from the open in average true ranges.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"ATR Periods", "Median Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {14, 5})
+        InitializeDisplaySettings(1, New String() {"Volatility Breakout"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty
@@ -200,6 +220,13 @@ End Class
 ''' </summary>
 Public NotInheritable Class CTypicalPrice
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Typical Price", "TYPICAL", "(high + low + close) / 3.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+        InitializeDisplaySettings(1, New String() {"Typical Price"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty
@@ -262,6 +289,16 @@ End Class
 ''' </summary>
 Public NotInheritable Class CUltimateOscillator
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Ultimate Oscillator", "ULT", "Williams' ultimate oscillator of the short, medium and long periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(3, New String() {"Short Periods", "Medium Periods", "Long Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, _
+                             New Single() {7, 14, 28})
+        InitializeDisplaySettings(1, New String() {"Ultimate Oscillator"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty
@@ -349,6 +386,16 @@ End Class
 ''' </summary>
 Public NotInheritable Class CVerticalHorizontalFilter
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Vertical Horizontal Filter", "VHF", "The period's high-low range over the sum of the closes' changes: high when trending.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {28})
+        InitializeDisplaySettings(1, New String() {"VHF"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty
@@ -416,6 +463,16 @@ End Class
 ''' </summary>
 Public NotInheritable Class CVolAccumulation
     Inherits CIndicatorBase
+
+    Public Sub New()
+        InitializeDescription("Volume Accumulation", "VACC", "The volume weighted by where the close lies in each bar, summed over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeAccumulation)
+        InitializeParameters(1, New String() {"Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypePeriod}, _
+                             New Single() {14})
+        InitializeDisplaySettings(1, New String() {"Volume Accumulation"})
+    End Sub
+
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotExBase, ByVal oSignals As CVoteLineBase)
 
         Dim sProcedure As String = String.Empty

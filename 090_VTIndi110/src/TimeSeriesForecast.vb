@@ -555,6 +555,15 @@ End Class
 Public Class CTimeSeriesForecast
 	Inherits CIndicatorBase
 
+	Public Sub New()
+		InitializeDescription("Time Series Forecast", "TSF", "The least-squares line over the periods carried one bar forward.")
+		InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
+		InitializeParameters(1, New String() {"Periods"}, _
+		                     New enuParamType() {enuParamType.enuParamTypePeriod}, _
+		                     New Single() {14})
+		InitializeDisplaySettings(1, New String() {"TSF"})
+	End Sub
+
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
            Dim sMsg As String = String.Empty

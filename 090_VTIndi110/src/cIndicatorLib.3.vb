@@ -159,9 +159,9 @@ Public Overrides Function indPriceRateOfChange(ByVal lStartRec As Integer, ByVal
         ReDim Preserve afROC(lStartRec + lNumRec - 1)
 
 
-        ' The elements at lStartRec are passed along with lNumRec, so afClose must hold at least
+        ' The routine reads from lStartRec for lNumRec records, so afClose must hold at least
         ' lStartRec + lNumRec elements.
-        nRetVal = indPriceRateOfChangeCPP(afClose(lStartRec), nPeriods, afROC(lStartRec), lNumRec)
+        nRetVal = indPriceRateOfChangeCPP(afClose, nPeriods, afROC, lNumRec, lStartRec)
         indPriceRateOfChange = (nRetVal <> 0)
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -477,9 +477,9 @@ Public Overrides Function indRelStrengthIndex(ByVal lStartRec As Integer, ByVal 
         ReDim Preserve afRSI(lStartRec + lNumRec - 1)
 
 
-        nRetVal = indRelStrengthIndexCPP(afClose(lStartRec), nPeriods, afRSI(lStartRec), lNumRec)
+        nRetVal = indRelStrengthIndexCPP(afClose, nPeriods, afRSI, lNumRec, lStartRec)
 
-        ' Under Option Strict Off, any nonzero native result converts to True.
+        ' Under Option Strict Off, any nonzero result converts to True.
         indRelStrengthIndex = nRetVal
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -546,13 +546,13 @@ Public Overrides Function indSimpleMovAvg(ByVal lStartRec As Integer, ByVal lNum
         ReDim Preserve afMovAvg(lStartRec + lNumRec - 1)
 
         If lStartRec <= 0 Then
-            nRetVal = indSimpleMovAvgCPP(afData(lStartRec), nPeriods, afMovAvg(lStartRec), lNumRec)
+            nRetVal = indSimpleMovAvgCPP(afData, nPeriods, afMovAvg, lNumRec, lStartRec)
             bReturn = (nRetVal <> 0)
         Else
             ' Don't do the calculation from the beginning. In this case pass in
             ' a temp array for the results of the calculation.
             ReDim afTemp(lStartRec + lNumRec - 1)
-            nRetVal = indSimpleMovAvgCPP(afData(lStartRec), nPeriods, afTemp(lStartRec), lNumRec)
+            nRetVal = indSimpleMovAvgCPP(afData, nPeriods, afTemp, lNumRec, lStartRec)
             bReturn = (nRetVal <> 0)
             ' Now copy the results of the full periods from lStartRec on
             ' into the return array

@@ -36,6 +36,14 @@ Public Class CBrokerage
     Private msBrokerage As String
     Private moStats As DataSet
 
+    ''' <summary>
+    ''' sBrokerage names the broker in every report's header.
+    ''' </summary>
+    Public Sub New(ByVal sBrokerage As String)
+        MyBase.New()
+        msBrokerage = sBrokerage
+    End Sub
+
 #End Region
 #Region "Top - Cleanup"
     ' The Dispose method must be called to close and

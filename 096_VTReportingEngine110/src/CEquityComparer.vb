@@ -22,6 +22,16 @@ Public Class CEquityComparer
     ''' carries its own sort direction.
     ''' </summary>
     Dim matSort() As typePortSimCompareField
+
+    ''' <summary>
+    ''' atSort may be Nothing: then only the date and intraday-money rules order the orders.
+    ''' </summary>
+    Public Sub New(ByVal atSort() As typePortSimCompareField, ByVal bReUseIntradayMoney As Boolean)
+        MyBase.New()
+        matSort = If(atSort, New typePortSimCompareField() {})
+        mbReUseIntradayMoney = bReUseIntradayMoney
+    End Sub
+
     Public Function Compare(ByVal oX As Object, ByVal oY As Object) As Integer Implements System.Collections.IComparer.Compare
         
         Dim sError As String = String.Empty

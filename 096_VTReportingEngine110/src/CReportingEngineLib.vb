@@ -24,6 +24,8 @@ Public Class CReportingEngineLib
 
         Try
 
+            ' The licence object is made once; every call asks the licences again.
+            If goSecurity Is Nothing Then goSecurity = New CSecurity
             goSecurity.Initialize()
 
         Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sHandlerMsg)

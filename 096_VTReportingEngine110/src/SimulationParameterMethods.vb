@@ -9,6 +9,11 @@ Imports System.Runtime.InteropServices
 Public Class CSimulationFixedDollarAmount
     Inherits CSimulationMethodBase
 
+    Public Sub New()
+        InitializeDescription("Fixed Dollar Amount", "Fixed $", "Invests the same dollar amount in every trade.")
+        InitializeParameters(1, New String() {"Dollar Amount"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {10000})
+    End Sub
+
 #Region " GetIncrement()    "
     ''' <summary>
     ''' Returns ParameterValue(0) unchanged; none of the arguments is read.
@@ -58,6 +63,11 @@ End Class
 Public Class CSimulationPercentOfEquity
     Inherits CSimulationMethodBase
 
+    Public Sub New()
+        InitializeDescription("% of Equity", "% Equity", "Invests a percentage of the current equity in every trade.")
+        InitializeParameters(1, New String() {"Percent of Equity"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {10})
+    End Sub
+
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double
         Dim sNativeError As String = String.Empty
@@ -96,6 +106,11 @@ End Class
 ''' </summary>
 Public Class CSimulationNNPercentOfEquity
     Inherits CSimulationMethodBase
+
+    Public Sub New()
+        InitializeDescription("Advisor % of Equity", "Adv % Equity", "Invests a percentage of the current equity that moves with the trade's advisor rating, along the line through two rating-percent points.")
+        InitializeParameters(4, New String() {"Low Rating", "Percent at Low Rating", "High Rating", "Percent at High Rating"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, New Single() {0, 5, 100, 15})
+    End Sub
 
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double
@@ -141,6 +156,11 @@ End Class
 ''' </summary>
 Public Class CSimulationOptimalF
     Inherits CSimulationMethodBase
+
+    Public Sub New()
+        InitializeDescription("Optimal f", "Optimal f", "Invests the current equity times the optimal f of the trades, scaled by a factor.")
+        InitializeParameters(1, New String() {"Factor"}, New enuParamType() {enuParamType.enuParamTypeFloat}, New Single() {0.5})
+    End Sub
 
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double
@@ -210,6 +230,11 @@ End Class
 Public Class CSimulationFixedTradeSize
     Inherits CSimulationMethodBase
 
+    Public Sub New()
+        InitializeDescription("Fixed Trade Size", "Fixed Size", "Trades the same number of shares or contracts every time.")
+        InitializeParameters(1, New String() {"Trade Size"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {100})
+    End Sub
+
 #Region " GetIncrement()    "
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, _
                                            ByVal oParameters As ZenveLor.CEquityParameters, _
@@ -257,6 +282,11 @@ End Class
 Public Class CSimulationNNTradeSize
     Inherits CSimulationMethodBase
 
+    Public Sub New()
+        InitializeDescription("Advisor Trade Size", "Adv Size", "Trades a number of shares or contracts that moves with the trade's advisor rating, along the line through two rating-size points.")
+        InitializeParameters(4, New String() {"Low Rating", "Size at Low Rating", "High Rating", "Size at High Rating"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {0, 50, 100, 150})
+    End Sub
+
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double
         Dim sNativeError As String = String.Empty
@@ -301,6 +331,11 @@ End Class
 ''' </summary>
 Public Class CSimulationKelly
     Inherits CSimulationMethodBase
+
+    Public Sub New()
+        InitializeDescription("Kelly", "Kelly", "Sizes each trade by the Kelly fraction of the closed trades so far, against the largest loss.")
+        InitializeParameters(3, New String() {"Default Dollar Amount", "Minimum Closed Trades", "Kelly Fraction"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, New Single() {10000, 10, 0.5})
+    End Sub
 
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails,
                                                ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double,
@@ -401,6 +436,11 @@ End Class
 ''' </summary>
 Public Class CSimulationDollarToEquity
     Inherits CSimulationMethodBase
+
+    Public Sub New()
+        InitializeDescription("Dollar to Equity", "$ to Equity", "Invests a base dollar amount that steps up or down with each full equity step gained or lost since the start.")
+        InitializeParameters(3, New String() {"Base Dollar Amount", "Equity Step", "Dollar Step"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {10000, 10000, 1000})
+    End Sub
 
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double
@@ -504,6 +544,11 @@ End Class
 ''' </summary>
 Public Class CSimulationSizeToEquity
     Inherits CSimulationMethodBase
+
+    Public Sub New()
+        InitializeDescription("Size to Equity", "Size to Equity", "Trades a base size that steps up or down with each full equity step gained or lost since the start.")
+        InitializeParameters(3, New String() {"Base Size", "Equity Step", "Size Step"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, New Single() {100, 10000, 10})
+    End Sub
 
     Public Overrides Function CalculateInvestment(ByVal oDP As ZenveLor.CNSDPBase, ByVal oParameters As ZenveLor.CEquityParameters, ByVal oEquityRunDetails As ZenveLor.CEquityRunDetails, ByVal aoEquityOrder() As ZenveLor.CEquityOrder, ByVal dMargin As Double, ByVal aoAllEquityOrder() As ZenveLor.CEquityOrder) As Double
         Dim dResult As Double

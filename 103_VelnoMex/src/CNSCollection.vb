@@ -15,7 +15,7 @@ Public Class CNSCollection
 
     Private moCollection As SortedList
 
-    Private Sub Initialize()
+    Public Sub New()
         moCollection = New SortedList()
     End Sub
 

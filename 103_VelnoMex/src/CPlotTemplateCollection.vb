@@ -8,7 +8,7 @@ Public Class CPlotTemplateCollection
     Implements INSCollection
     Private moCollection As SortedList
 
-    Private Sub Initialize()
+    Public Sub New()
         moCollection = New SortedList
     End Sub
 

@@ -12,7 +12,7 @@ Public Class frmPlottable
     ''' The settings control is not in the designer file. The hidden label lblctlPlottableSettings1
     ''' only marks its place and size.
     ''' </summary>
-    Private WithEvents ctlPlottableSettings1 As ctlPlottableSettings
+    Private WithEvents ctlPlottableSettings1 As New ctlPlottableSettings
     ''' <summary>
     ''' Carries no arguments and is raised for symbol, parameter and display changes alike, so
     ''' listeners must re-read the plottable themselves.

@@ -8,7 +8,7 @@ Imports System.Runtime.InteropServices
 
 Public Class frmThrottleOrders
 
-    Private WithEvents ctlThrottleOrders1 As VelnoMex.ctlThrottleOrders
+    Private WithEvents ctlThrottleOrders1 As New VelnoMex.ctlThrottleOrders
 
     Friend Event OnChartSymbol(ByVal sSymbol As String, _
                                 ByVal sCountry As String, _

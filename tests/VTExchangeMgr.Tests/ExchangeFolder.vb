@@ -14,6 +14,8 @@ Imports VTExchangeMgr110
 ''' </summary>
 Friend Module ExchangeFolder
     Friend msDir As String
+    ''' <summary>What a step of WhenShown threw.</summary>
+    Friend moStepError As Exception
 
     Friend Function ShippedDatabase() As String
         Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "out", "Database", "ExchangeInfo.otd"))
@@ -57,6 +59,7 @@ Friend Module ExchangeFolder
     ''' </summary>
     Friend Sub WhenShown(ByVal ParamArray aoSteps() As Object)
         Dim nStep As Integer = 0
+        moStepError = Nothing
         Dim oTimer As New Timer() With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
                                     If nStep >= aoSteps.Length Then oTimer.Stop() : Exit Sub
@@ -64,8 +67,18 @@ Friend Module ExchangeFolder
                                         If oForm.Visible AndAlso (oForm.Name = CStr(aoSteps(nStep)) OrElse oForm.Text = CStr(aoSteps(nStep))) Then
                                             Dim oAction As Object = aoSteps(nStep + 1)
                                             nStep += 2
-                                            ' Posted, so that a dialog the step opens doesn't hold up the timer.
-                                            oForm.BeginInvoke(New Action(Sub() oAction.Invoke(oForm)))
+                                            ' Posted, so that a dialog the step opens doesn't hold up the timer. A step
+                                            ' that fails closes the windows, and the test's call returns.
+                                            oForm.BeginInvoke(New Action(Sub()
+                                                                             Try
+                                                                                 oAction.Invoke(oForm)
+                                                                             Catch ex As Exception
+                                                                                 moStepError = ex
+                                                                                 For Each oOpen As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                                                                     oOpen.Close()
+                                                                                 Next
+                                                                             End Try
+                                                                         End Sub))
                                             Exit For
                                         End If
                                     Next

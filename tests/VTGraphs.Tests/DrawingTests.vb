@@ -19,6 +19,7 @@ Public Class DrawingTests
         Directory.CreateDirectory(sLog)
         moLib.InitError(sLog, "VTGraphs.log")
         moLib.ResetError()
+        VelnoMex.goGlobals = New VelnoMex.CGlobals With {.Mode = enuMode.REAL_MODE}
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -41,6 +42,7 @@ Public Class DrawingTests
     ''' <summary>The lines drawn at the last paint, in prices and TBOs, handles left out.</summary>
     Private Shared Function Drawn(ByVal oChart As CMadeChart) As Single()()
         oChart.Lines.Clear()
+        oChart.Texts.Clear()
         oChart.Paint()
         Return oChart.Lines.Where(Function(l) l.nFlags = 0).Select(Function(l) New Single() {
             CSng(Math.Round(oChart.XDevToUser(l.fX1, 1), 2)), CSng(Math.Round(oChart.YDevToUser(l.fY1, 1), 2)),

@@ -301,7 +301,7 @@ Public Class CMadeData
     End Sub
     Public Overrides Property TBO(ByVal nRec As Integer) As Integer
         Get
-            Throw New NotSupportedException()
+            Return nRec
         End Get
         Set(value As Integer)
             Throw New NotSupportedException()

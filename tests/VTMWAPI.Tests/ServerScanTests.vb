@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
@@ -35,9 +36,9 @@ Public Class ServerScanTests
     Private Sub LogOn(ByVal sUser As String)
         Dim nGatewayPort As Integer = FreePort()
 
+        Call New CMWAPILib().InitError("VTMWAPI.Tests.log")
         moServer = New CGeometryServer
         moServer.Start(nGatewayPort, FreePort(), 500)
-        Call New CMWAPILib().InitError("VTMWAPI.Tests.log")
         moAPI = New CServerScanAPI
         AddHandler moAPI.OnLogon, Sub(nStatus As ObviRia.enuNSError)
                                       mnLogon = nStatus
@@ -77,6 +78,34 @@ Public Class ServerScanTests
             ' The server knows the symbol by its own id and sent it one of these geometries.
             tGot.lSymbolId = ObviRia.tSymbol.Key("IBM", "US", CByte(enuSymbolType.enuSymbolTypeStock))
             Assert.Contains(tGot, moServer.SentGeometry(tGot.lSymbolId))
+        Finally
+            LogOff()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A history request for registered symbols is answered a day at a time, each day with the
+    ''' geometry of every symbol, then completed.
+    ''' </summary>
+    <Fact>
+    Public Sub RequestedHistoryArrivesDayByDayThenCompletes()
+        Dim alId() As Integer = Nothing
+        Dim adDates As New List(Of Date)
+        Dim oCompleted As New ManualResetEvent(False)
+
+        Try
+            LogOn("trader")
+            AddHandler moAPI.OnGeometryHistory, Sub(nPeriodicity As enuPeriodicity, nCompression As Short, dDate As Date, oGeometry As CGeometryData, oClock As CSymbolClockData, bDateCompleted As Boolean)
+                                                    If oGeometry.Count = 2 AndAlso oClock.Count = 2 AndAlso _
+                                                       oGeometry.GeometryData(0).lSymbolId + oGeometry.GeometryData(1).lSymbolId = alId(0) + alId(1) Then adDates.Add(dDate)
+                                                End Sub
+            AddHandler moAPI.OnGeometryHistoryCompleted, Sub(nPeriodicity As enuPeriodicity, nCompression As Short) oCompleted.Set()
+            moAPI.RegisterSymbols(New String() {"IBM", "MSFT"}, New String() {"US", "US"}, New String() {"NYSE", "NASDAQ"}, _
+                                  New enuSymbolType() {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeStock}, 2, alId)
+            moAPI.RequestGeometryHistory(CType(alId.Clone(), Integer()), 2, #3/4/2024#, #3/6/2024#, enuPeriodicity.enuPeriodDaily, 1)
+
+            Assert.True(oCompleted.WaitOne(30000), "history not completed")
+            Assert.Equal(New Date() {#3/4/2024#, #3/5/2024#, #3/6/2024#}, adDates.ToArray())
         Finally
             LogOff()
         End Try
