@@ -145,12 +145,12 @@ Public Class CGatewayConn
     Private mdLastCompleteDate As Date
     Private moConnection As CConnection
     Private mnCookie As Integer
-    Private moConnectThread As TELDAREL.CThread
+    Private moConnectThread As CThread
     Private moSyncLock As VelnoMex.CNSLock = New VelnoMex.CNSLock("", "Gateway Connect Thread Lock", 30000)
     ' allows only one connect operation
     Private moConnectSemaphore As New System.Threading.Semaphore(1, 1)
 
-    Private moFileThread As TELDAREL.CThread
+    Private moFileThread As CThread
     Private mdLastUpdate As Date
 #End Region
 
@@ -196,10 +196,10 @@ Public Class CGatewayConn
 
         Me.moSyncLock.AcquireWriterLock()
         Try
-            Me.moConnectThread = New TELDAREL.CThread("", "Login Gateway", AddressOf Me.ConnectThread, _
+            Me.moConnectThread = New CThread("", "Login Gateway", AddressOf Me.ConnectThread, _
                            True)
             ' start async connect
-            TELDAREL.CThreadPool.AddThread(Me.moConnectThread, oResult)
+            CThreadPool.AddThread(Me.moConnectThread, oResult)
         Finally
             Me.moSyncLock.ReleaseWriterLock()
         End Try

@@ -34,4 +34,10 @@ Public Enum enuSymbolType
    enuCustomBasket
    enuCollateral
    enuCashEq
+   ' The symbol types of the scan and analytics services (25 to 28), which the gateway's
+   ' entitlements and the service clients name (006 CLoginResult.IsEntitledForSymbolType).
+   enuRTScan
+   enuOmniScan
+   enuOmniVest
+   enuSnapshot
 End Enum

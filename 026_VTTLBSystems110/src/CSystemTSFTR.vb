@@ -9,6 +9,13 @@ Imports ZenveLor
 Public Class CSystemTSFTR
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Time Series Forecast Trend Reversal", "TSFTR", "Signals a trend reversal when the MACD of the time-series forecast crosses its exponential average and the forecast has passed the pivot set at the previous opposite crossing.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(5, New String() {"Forecast Periods", "Fast Periods", "Slow Periods", "MA Periods", "Filter Window"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {14, 12, 26, 9, 5})
+        InitializeDisplaySettings(2, New String() {"Time Series Forecast", "MACD Histogram"})
+    End Sub
+
     ''' <summary>
     ''' The warmup is the largest of the five parameters. For example, 14, 12, 26, 9 and 5 give 26.
     ''' The Single maximum is rounded to Integer on return.
@@ -148,7 +155,7 @@ Public Class CSystemTSFTR
                 ' more than nFilterWindow bars since that pivot, and the forecast above it. For
                 ' example, a pivot at 40 with a window of 5 allows bars 46 onward.
                 If (nIndex > lShortPivotIndex + nFilterWindow) And (lShortPivotIndex > 0) And (afFullTSF(nIndex) > fShortPivotTSF) Then
-                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.LongEntry1, nIndex, afFullTSF(nIndex), ZenveLor.enuPCDChartZone.Auto)
+                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, nIndex, afFullTSF(nIndex), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
 
                 ' The new short pivot is the lower forecast of the previous and current bar. The
@@ -166,7 +173,7 @@ Public Class CSystemTSFTR
                 ' Mirror of the long case: the MACD is strictly below its average after being
                 ' strictly above it, and the forecast is below the long pivot.
                 If (nIndex > lLongPivotIndex + nFilterWindow) And (lLongPivotIndex > 0) And (afFullTSF(nIndex) < fLongPivotTSF) Then
-                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.ShortEntry1, nIndex, afFullTSF(nIndex), ZenveLor.enuPCDChartZone.Auto)
+                    oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, nIndex, afFullTSF(nIndex), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
 
                 ' The new long pivot is the higher forecast of the previous and current bar.
@@ -204,7 +211,7 @@ Public Class CSystemTSFTR
                 afPlotMinMax(1) = oIndicators.indMax(nStartRec, lNumRec, afFullTSF)
 
                 'Plot the buy/sell threshold indicator lines
-                oPlot.PlotFullScaleCustom(2, afPlotMinMax, asLabels, afFullTSF, afFullTSF, True, oPlot.Palette(ZenveLor.enuPCDPalette.Palette1))
+                oPlot.PlotFullScaleCustom(2, afPlotMinMax, asLabels, afFullTSF, afFullTSF, True, oPlot.Palette(ZenveLor.enuPCDPalette.enuPalSysplot1))
 
                 'Plot the time-series forecast
                 oPlot.PlotFullIndicator(nStartRec + nIndex, nEndRec, afFullTSF, manLineColor(0), manLineStyle(0), manLineWidth(0), afFullTSF, afFullTSF)

@@ -14,6 +14,13 @@ Imports VTStops110
 Public Class CStops_SimplePositionTrailingProfit
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Simple Position Trailing Profit Stop", "SimplePosTrailing", "Trails the stop a fixed amount below the highest value of the whole position since entry.")
+        InitializeParameters(3, New String() {"Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {25, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 #Region "Public methods and properties"
 
     Public Overrides ReadOnly Property Summary() As String
@@ -26,16 +33,16 @@ Public Class CStops_SimplePositionTrailingProfit
                 ' None, get no unit word. After a logged native exception the getter returns
                 ' Nothing.
                 Select Case mnUnit
-                    Case enuPriceUnit.Point
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return msName & " with  a stop of " & mafParamValue(0).ToString & " points."
 
-                    Case enuPriceUnit.Percent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return msName & " with  a stop of " & mafParamValue(0).ToString & " percent."
 
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return msName & " with  a stop of " & mafParamValue(0).ToString & " ATR."
 
-                    Case enuPriceUnit.PIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         Return msName & " with  a stop of " & mafParamValue(0).ToString & " PIP."
 
                     Case Else
@@ -212,7 +219,7 @@ Public Class CStops_SimplePositionTrailingProfit
         If oDP Is Nothing Then Exit Sub
         If oDP.Close(lEntryRec - 1) < 0 Then Exit Sub
         ' The ATR unit needs a positive ATR period in param 1.
-        If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+        If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
         'Default...
         tExitInfo.bActive = True
@@ -255,7 +262,7 @@ Public Class CStops_SimplePositionTrailingProfit
         dtExpiration = CType(oDP.Date(oDP.NumRec - 1), Date).AddDays(1)
 
         For Each posInfo As CPositionInfo In colPositions
-            If posInfo.SymbolType = enuSymbolType.OptionContract Then
+            If posInfo.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 ' Only option legs count, and the earliest expiration wins.
                 If posInfo.Contract.ExpirationDate < dtExpiration Then
                     dtExpiration = posInfo.Contract.ExpirationDate
@@ -307,14 +314,14 @@ Public Class CStops_SimplePositionTrailingProfit
                 ' touch bar becomes the exit bar.
                 If afLow(nBar) <= tExitInfo.fCurrentLossLevel Then
                     tExitInfo.nExitBar = nBar
-                    tExitInfo.nSigExit = enuStops.MSEP_PositionTrailingProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionTrailing
                     tExitInfo.bDirection = bLong
                     Exit Sub
                 End If
             Else
                 If afHigh(nBar) >= tExitInfo.fCurrentLossLevel Then
                     tExitInfo.nExitBar = nBar
-                    tExitInfo.nSigExit = enuStops.MSEP_PositionTrailingProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionTrailing
                     tExitInfo.bDirection = bLong
                     Exit Sub
                 End If
@@ -388,29 +395,29 @@ Public Class CStops_SimplePositionTrailingProfit
         Dim fOffset As Single
 
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 'The position margin
                 fOffset = CSng(CTradeStats.Margin(colPositions, 1.0!) * fParamValue * 0.01)
 
-            Case enuPriceUnit.Point
+            Case enuPriceUnit.enuPriceUnitPoints
                 'Just set the offset to the parameter value...
                 fOffset = fParamValue
 
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 ' Uses the ATR of the bar before entry with the period in param 1.
                 fatr = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 fOffset = fatr * fParamValue
 
-            Case enuPriceUnit.PIP
+            Case enuPriceUnit.enuPriceUnitPip
                 ' Only FX symbols scale by pip size; other symbols use the parameter as
                 ' points.
-                If oDP.SymbolType = enuSymbolType.FX_Currency Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     fOffset = CSng(oDP.ProfitData.Pip * fParamValue)
                 Else
                     fOffset = fParamValue
                 End If
 
-            Case enuPriceUnit.None
+            Case enuPriceUnit.enuPriceUnitNone
                 'No offset
                 fOffset = 0
 
@@ -428,7 +435,7 @@ Public Class CStops_SimplePositionTrailingProfit
         Dim fatr As Single
 
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 'The position margin
                 dMargin = CTradeStats.Margin(colPositions, 1.0!)
 
@@ -438,11 +445,11 @@ Public Class CStops_SimplePositionTrailingProfit
                     Return mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.Point
+            Case enuPriceUnit.enuPriceUnitPoints
                 'Just set the offset to the parameter value...
                 Return fOffset
 
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 fatr = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
 
                 ' Only finite, positive ATR values are divided by.
@@ -452,14 +459,14 @@ Public Class CStops_SimplePositionTrailingProfit
                     Return mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.PIP
-                If oDP.SymbolType = enuSymbolType.FX_Currency Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     Return fOffset / CSng(oDP.ProfitData.Pip)
                 Else
                     Return fOffset
                 End If
 
-            Case enuPriceUnit.None
+            Case enuPriceUnit.enuPriceUnitNone
                 'No offset
                 Return 0
 
@@ -479,6 +486,13 @@ End Class
 ''' </summary>
 Public Class CStops_UpTrailing
     Inherits CStops_SimpleTrailingProfit
+
+    ''' <summary>
+    ''' The parameters, lines and stop settings are the simple trailing stop's; only the name is its own.
+    ''' </summary>
+    Public Sub New()
+        InitializeDescription("Up Trailing Stop", "UpTrailing", "Trails the stop a fixed distance behind the lows since entry, always as for a long position.")
+    End Sub
 #Region "Public methods and properties"
 
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, _

@@ -5,22 +5,29 @@ Imports VelnoMex
 Public Class CStops_PositionFixedLoss
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Position Fixed Loss Stop", "PosFixedLoss", "Exits when the value of the whole position has fallen a fixed amount below its value at entry; the level is the underlying price at which that happens.")
+        InitializeParameters(3, New String() {"Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {50, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
     Public Overrides ReadOnly Property Summary() As String
         Get
             Dim sSummary As String = String.Empty
 
             Try
                 Select Case mnUnit
-                    Case enuPriceUnit.PointsUnit
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Summary = "Position Fixed Loss Stop with a stop of " & mafParamValue(0).ToString() & " points."
 
-                    Case enuPriceUnit.PercentUnit
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Summary = "Position Fixed Loss Stop with a stop of " & mafParamValue(0).ToString() & " percent."
 
-                    Case enuPriceUnit.AtrUnit
+                    Case enuPriceUnit.enuPriceUnitATR
                         Summary = "Position Fixed Loss Stop with a stop of " & mafParamValue(0).ToString() & " ATR."
 
-                    Case enuPriceUnit.PipUnit
+                    Case enuPriceUnit.enuPriceUnitPip
                         Summary = "Position Fixed Loss Stop with a stop of " & mafParamValue(0).ToString() & " PIP."
 
                     Case Else
@@ -177,7 +184,7 @@ Public Class CStops_PositionFixedLoss
             Exit Sub
         End If
 
-        If mnUnit = enuPriceUnit.AtrUnit Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             ' Parameter 1 is the period handed to ATREx and must be positive.
             If CInt(mafParamValue(1)) <= 0 Then
                 Exit Sub
@@ -210,7 +217,7 @@ Public Class CStops_PositionFixedLoss
         ' ends the scan. The earliest option expiration wins.
         dtExpirationDate = oDP.Date(oDP.NumRec - 1).AddDays(1)
         For lC = 0 To colPositions.Count - 1
-            If colPositions(lC).SymbolType = enuSymbolType.OptionType Then
+            If colPositions(lC).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 If colPositions(lC).Contract.ExpirationDate < dtExpirationDate Then
                     dtExpirationDate = colPositions(lC).Contract.ExpirationDate
                 End If
@@ -233,7 +240,7 @@ Public Class CStops_PositionFixedLoss
         ' Once bHasLegacyStocks turns True it stays True, so it ends True exactly when at least
         ' one position is an option; only then is the level recomputed every bar below.
         For lC = 0 To colPositions.Count - 1
-            If bHasLegacyStocks = False AndAlso colPositions(lC).SymbolType <> enuSymbolType.OptionType Then
+            If bHasLegacyStocks = False AndAlso colPositions(lC).SymbolType <> enuSymbolType.enuSymbolTypeOption Then
                 bHasLegacyStocks = False
             Else
                 bHasLegacyStocks = True
@@ -274,14 +281,14 @@ Public Class CStops_PositionFixedLoss
                     If afLow(lRec) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
                         tExitInfo.bDirection = bDirection
-                        tExitInfo.nSigExit = enuStops.msPositionFixedLoss
+                        tExitInfo.nSigExit = enuStops.enuStopPositionFixedLoss
                         Exit Sub
                     End If
                 Else
                     If afHigh(lRec) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lRec
                         tExitInfo.bDirection = bDirection
-                        tExitInfo.nSigExit = enuStops.msPositionFixedLoss
+                        tExitInfo.nSigExit = enuStops.enuStopPositionFixedLoss
                         Exit Sub
                     End If
                 End If
@@ -336,27 +343,27 @@ Public Class CStops_PositionFixedLoss
         Dim fOffset As Single
 
         Select Case mnUnit
-            Case enuPriceUnit.PercentUnit
+            Case enuPriceUnit.enuPriceUnitPercent
                 ' This is a percent of margin. For example, margin 2000 with parameter 5 gives
                 ' 100.
                 fOffset = CSng(VelnoMex.CTradeStats.Margin(colPositions, 1.0F) * mafParamValue(0) * 0.01)
 
-            Case enuPriceUnit.PointsUnit
+            Case enuPriceUnit.enuPriceUnitPoints
                 fOffset = mafParamValue(0)
 
-            Case enuPriceUnit.AtrUnit
+            Case enuPriceUnit.enuPriceUnitATR
                 fAtr = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 fOffset = CSng(fAtr * mafParamValue(0))
 
-            Case enuPriceUnit.PipUnit
+            Case enuPriceUnit.enuPriceUnitPip
                 ' Only Forex scales by pip size; other symbols use the parameter as raw points.
-                If oDP.SymbolType = enuSymbolType.ForexType Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     fOffset = CSng(oDP.ProfitData.Pip * mafParamValue(0))
                 Else
                     fOffset = mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.NoUnit
+            Case enuPriceUnit.enuPriceUnitNone
                 fOffset = 0
         End Select
 
@@ -369,7 +376,7 @@ Public Class CStops_PositionFixedLoss
 
         ' An unlisted unit falls through and returns 0, the function's default.
         Select Case mnUnit
-            Case enuPriceUnit.PercentUnit
+            Case enuPriceUnit.enuPriceUnitPercent
                 dblPositionMargin = VelnoMex.CTradeStats.Margin(colPositions, 1.0F)
                 ' With zero margin the current parameter is kept rather than dividing by zero.
                 If dblPositionMargin <> 0.0 Then
@@ -378,10 +385,10 @@ Public Class CStops_PositionFixedLoss
                     Return mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.PointsUnit
+            Case enuPriceUnit.enuPriceUnitPoints
                 Return fOffset
 
-            Case enuPriceUnit.AtrUnit
+            Case enuPriceUnit.enuPriceUnitATR
                 fAtr = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1)))
                 ' An ATR that is nonpositive or beyond ±1e38 leaves the parameter unchanged.
                 If fAtr > -1.0E+38 And fAtr < 1.0E+38 And fAtr > 0.0F Then
@@ -390,14 +397,14 @@ Public Class CStops_PositionFixedLoss
                     Return mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.PipUnit
-                If oDP.SymbolType = enuSymbolType.ForexType Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     Return fOffset / CSng(oDP.ProfitData.Pip)
                 Else
                     Return fOffset
                 End If
 
-            Case enuPriceUnit.NoUnit
+            Case enuPriceUnit.enuPriceUnitNone
                 Return 0
 
         End Select

@@ -9,6 +9,13 @@ Imports VelnoMex
 ''' </summary>
 Public Class CStops_PositionFixedProfit
     Inherits ZenveLor.CStopBase
+
+    Public Sub New()
+        InitializeDescription("Position Fixed Profit Stop", "PosFixedProfit", "Takes profit when the value of the whole position has risen a fixed amount above its value at entry; the level is the underlying price at which that happens.")
+        InitializeParameters(3, New String() {"Target", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {100, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Target"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
 #Region "IStop Interface Implementation"
     '******************************************************************************
     'Property:      Summary
@@ -22,16 +29,16 @@ Public Class CStops_PositionFixedProfit
             Try
                 ' The unit text follows mnUnit. Units not listed get no unit word.
                 Select Case (mnUnit)
-                    Case enuPriceUnit.PriceScale  'Points
+                    Case enuPriceUnit.enuPriceUnitPoints  'Points
                         Summary = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " points."
 
-                    Case enuPriceUnit.PriceScalePercent  'Percent
+                    Case enuPriceUnit.enuPriceUnitPercent  'Percent
                         Summary = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " percent."
 
-                    Case enuPriceUnit.NumATRs  'ATR
+                    Case enuPriceUnit.enuPriceUnitATR  'ATR
                         Summary = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " ATR."
 
-                    Case enuPriceUnit.PipsFX  'PIPS
+                    Case enuPriceUnit.enuPriceUnitPip  'PIPS
                         Summary = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString & " PIPs."
 
                     Case Else
@@ -184,7 +191,7 @@ Public Class CStops_PositionFixedProfit
         End If
 
         ' ATR units need a positive period in mafParamValue(1). Otherwise no level is set.
-        If mnUnit = enuPriceUnit.NumATRs AndAlso CInt(mafParamValue(1)) <= 0 Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR AndAlso CInt(mafParamValue(1)) <= 0 Then
             Exit Sub
         End If
 
@@ -215,7 +222,7 @@ Public Class CStops_PositionFixedProfit
         ' dtExpiration starts one day after the last bar, so when no futures are held the expiry
         ' check in the bar loop never fires.
         For lCtr = 0 To colPositions.Count - 1
-            If colPositions(lCtr).SymbolType = enuSymbolType.Future AndAlso colPositions(lCtr).Contract.ExpirationDate < dtExpiration Then
+            If colPositions(lCtr).SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso colPositions(lCtr).Contract.ExpirationDate < dtExpiration Then
                 dtExpiration = colPositions(lCtr).Contract.ExpirationDate
             End If
         Next
@@ -235,7 +242,7 @@ Public Class CStops_PositionFixedProfit
         ' This ends True if any position is a future. Once True it stays True, because the first
         ' branch only runs while it is still False.
         For lCtr = 0 To colPositions.Count - 1
-            If bHasFutures = False AndAlso colPositions(lCtr).SymbolType <> enuSymbolType.Future Then
+            If bHasFutures = False AndAlso colPositions(lCtr).SymbolType <> enuSymbolType.enuSymbolTypeFuture Then
                 bHasFutures = False
             Else
                 bHasFutures = True
@@ -280,14 +287,14 @@ Public Class CStops_PositionFixedProfit
                 If fHigh(lBar) >= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = lBar
                     tExitInfo.bDirection = bPosDirection
-                    tExitInfo.nSigExit = enuStops.PositionFixedProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionFixedProfit
                     Exit Sub
                 End If
             Else
                 If fLow(lBar) <= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = lBar
                     tExitInfo.bDirection = bPosDirection
-                    tExitInfo.nSigExit = enuStops.PositionFixedProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionFixedProfit
                     Exit Sub
                 End If
             End If
@@ -434,23 +441,23 @@ Public Class CStops_PositionFixedProfit
         Dim fOffset As Single
 
         Select Case mnUnit
-            Case enuPriceUnit.PriceScalePercent 'percent
+            Case enuPriceUnit.enuPriceUnitPercent 'percent
                 fOffset = CType(CTradeStats.Margin(colPositions, 1) * mafParamValue(0) * (1 / 100), Single)
-            Case enuPriceUnit.PriceScale 'units
+            Case enuPriceUnit.enuPriceUnitPoints 'units
                 fOffset = mafParamValue(0)
-            Case enuPriceUnit.NumATRs 'ATR
+            Case enuPriceUnit.enuPriceUnitATR 'ATR
                 ' The ATR is taken on the bar before entry, matching the close used for the first
                 ' level.
                 fATR = CType(oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1))), Single)
                 fOffset = CType(fATR * mafParamValue(0), Single)
             ' Only forex spot scales by pip size. Other symbols use the setting as a raw value.
-            Case enuPriceUnit.PipsFX
-                If oDP.SymbolType = enuSymbolType.ForexSpot Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     fOffset = CType(oDP.ProfitData.Pip * mafParamValue(0), Single)
                 Else
                     fOffset = mafParamValue(0)
                 End If
-            Case enuPriceUnit.NoUnit 'None, Options
+            Case enuPriceUnit.enuPriceUnitNone 'None, Options
                 fOffset = 0
         End Select
 
@@ -467,7 +474,7 @@ Public Class CStops_PositionFixedProfit
         Dim dMargin As Double
 
         Select Case mnUnit
-            Case enuPriceUnit.PriceScalePercent 'percent
+            Case enuPriceUnit.enuPriceUnitPercent 'percent
                 dMargin = CTradeStats.Margin(colPositions, 1)
                 ' With zero margin the current setting is kept rather than dividing by zero.
                 If dMargin <> 0 Then
@@ -475,9 +482,9 @@ Public Class CStops_PositionFixedProfit
                 Else
                     CalculateParamFromOffset = mafParamValue(0)
                 End If
-            Case enuPriceUnit.PriceScale 'units
+            Case enuPriceUnit.enuPriceUnitPoints 'units
                 CalculateParamFromOffset = fOffset
-            Case enuPriceUnit.NumATRs 'ATR
+            Case enuPriceUnit.enuPriceUnitATR 'ATR
                 fATR = CType(oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(1))), Single)
                 ' An ATR that is not a finite positive value keeps the current setting.
                 If (fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0) Then
@@ -485,13 +492,13 @@ Public Class CStops_PositionFixedProfit
                 Else
                     CalculateParamFromOffset = mafParamValue(0)
                 End If
-            Case enuPriceUnit.PipsFX
-                If oDP.SymbolType = enuSymbolType.ForexSpot Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     CalculateParamFromOffset = fOffset / CSng(oDP.ProfitData.Pip)
                 Else
                     CalculateParamFromOffset = fOffset
                 End If
-            Case enuPriceUnit.NoUnit 'None, Options
+            Case enuPriceUnit.enuPriceUnitNone 'None, Options
                 CalculateParamFromOffset = 0
         End Select
 

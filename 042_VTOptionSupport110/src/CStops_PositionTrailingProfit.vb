@@ -9,6 +9,13 @@ Imports VelnoMex
 Public Class CStops_PositionTrailingProfit
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("Position Trailing Profit Stop", "PosTrailing", "Once the value of the whole position has gained the threshold, trails the stop the stop amount below the highest position value since.")
+        InitializeParameters(4, New String() {"Threshold", "Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {50, 25, 14, 0})
+        InitializeDisplaySettings(1, New String() {"Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPercent, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, True)
+    End Sub
+
     Public Overrides ReadOnly Property Summary() As String
         Get
             Dim sSummary As String = String.Empty
@@ -17,16 +24,16 @@ Public Class CStops_PositionTrailingProfit
                 Dim sPriceUnit As String, sArg1 As String, sArg2 As String
 
                 Select Case mnUnit
-                    Case enuPriceUnit.Dollar
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sPriceUnit = " points"
 
-                    Case enuPriceUnit.Percent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sPriceUnit = " percent"
 
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sPriceUnit = " ATR"
 
-                    Case enuPriceUnit.PIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sPriceUnit = " PIP"
 
                     Case Else
@@ -191,7 +198,7 @@ Public Class CStops_PositionTrailingProfit
             If oDP.Close(lEntryRec - 1) < 0 Then Exit Sub
 
             'only using ATR look back if Unit type is ATR
-            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+            If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
             ' When mbActive is set, the stop is armed from the entry bar and no threshold price is
             ' computed.
@@ -242,7 +249,7 @@ Public Class CStops_PositionTrailingProfit
             ' never ends the loop early. Otherwise it holds the earliest option expiration.
             Dim dtExpiration As Date = oDP.Date(oDP.NumRec - 1).AddDays(1)
             For lIndex As Integer = 0 To colPositions.Count - 1
-                If colPositions(lIndex).SymbolType = enuSymbolType.Option Then
+                If colPositions(lIndex).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     If colPositions(lIndex).Contract.ExpirationDate < dtExpiration Then
                         dtExpiration = colPositions(lIndex).Contract.ExpirationDate
                     End If
@@ -302,7 +309,7 @@ Public Class CStops_PositionTrailingProfit
                     End If
 
                     tExitInfo.nExitBar = lBarIndex
-                    tExitInfo.nSigExit = enuStops.msCLOSELOSS
+                    tExitInfo.nSigExit = enuStops.enuStopPositionTrailing
                     tExitInfo.bDirection = bLong1
                     Exit Sub
                 ElseIf tExitInfo.bActive = False Then    'stop activation has not been reached, checking activation
@@ -347,24 +354,24 @@ GetProfit:
     Private Function CalculateOffset(ByVal colPositions As List(Of CPositionInfo), ByVal oDP As CNSDPBase, ByVal lEntryRec As Integer, ByVal fParamValue As Single) As Single
         Dim fThreshold As Single
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 ' Percent of margin. For example, margin 2000 with parameter 25 gives 500.
                 fThreshold = CTradeStats.Margin(colPositions, 1.0F) * fParamValue * 0.01
-            Case enuPriceUnit.Dollar
+            Case enuPriceUnit.enuPriceUnitPoints
                 fThreshold = fParamValue
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 ' ATR is taken at the bar before entry with parameter 2 as lookback.
                 Dim fAverageTrueRange As Single = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
                 fThreshold = (fAverageTrueRange * fParamValue)
-            Case enuPriceUnit.PIP
-                If oDP.SymbolType = enuSymbolType.ForeignExchange Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     ' For forex a pip count is scaled by the pip size. Other symbols use the value
                     ' as given.
                     fThreshold = (oDP.ProfitData.Pip * fParamValue)
                 Else
                     fThreshold = fParamValue
                 End If
-            Case enuPriceUnit.None
+            Case enuPriceUnit.enuPriceUnitNone
                 fThreshold = 0
         End Select
         Return fThreshold
@@ -424,7 +431,7 @@ GetProfit:
         ' Converts a position-value offset into mnUnit as the inverse of CalculateOffset. For
         ' example, 500 with margin 2000 gives 25 percent.
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 Dim dPosMargin As Double = CTradeStats.Margin(colPositions, 1.0F)
                 If dPosMargin <> 0 Then
                     Return fOffset * 100.0F / dPosMargin
@@ -432,9 +439,9 @@ GetProfit:
                     Return mafParamValue(0)
                 End If
 
-            Case enuPriceUnit.Dollar
+            Case enuPriceUnit.enuPriceUnitPoints
                 Return fOffset
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 Dim fATR As Single = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
                 ' The ATR is used as a divisor only when it is finite and positive.
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
@@ -442,13 +449,13 @@ GetProfit:
                 Else
                     Return mafParamValue(0)
                 End If
-            Case enuPriceUnit.PIP
-                If oDP.SymbolType = enuSymbolType.ForeignExchange Then
+            Case enuPriceUnit.enuPriceUnitPip
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                     Return fOffset / CSng(oDP.ProfitData.Pip)
                 Else
                     Return fOffset
                 End If
-            Case enuPriceUnit.None
+            Case enuPriceUnit.enuPriceUnitNone
                 Return 0
 
         End Select

@@ -75,13 +75,13 @@ Public Class Signal
     '* Area for Constants used as flow control for Exit Setting *
     '**********************************************************
     <COTLanguageFunctions(), CProperty("LongSignal", , _CATEGORYSIGNALS, , , , CProperty.enuLongsShorts.ShortOnly, , Enums.ExcludedUserType.SignalStudyOnly)> _
-    Public Const LongSignal As enuSignals = enuSignals.Long
+    Public Const LongSignal As enuSignals = enuSignals.enuSignalsLong
 
     ''' <summary>
     ''' Signal constants exposed to scripts. Assign them to Type to mark a record.
     ''' </summary>
-    <COTLanguageFunctions(), CProperty("ShortSignal", , _CATEGORYSIGNALS, , , , CProperty.enuLongsShorts.ShortOnly, , Enums.ExcludedUserType.SignalStudyOnly)> Public Const ShortSignal As enuSignals = enuSignals.Short
-    <COTLanguageFunctions(), CProperty("ExitSignal", , _CATEGORYSIGNALS, , , , CProperty.enuLongsShorts.ShortOnly, , Enums.ExcludedUserType.SignalStudyOnly)> Public Const ExitSignal As enuSignals = enuSignals.Exit
+    <COTLanguageFunctions(), CProperty("ShortSignal", , _CATEGORYSIGNALS, , , , CProperty.enuLongsShorts.ShortOnly, , Enums.ExcludedUserType.SignalStudyOnly)> Public Const ShortSignal As enuSignals = enuSignals.enuSignalsShort
+    <COTLanguageFunctions(), CProperty("ExitSignal", , _CATEGORYSIGNALS, , , , CProperty.enuLongsShorts.ShortOnly, , Enums.ExcludedUserType.SignalStudyOnly)> Public Const ExitSignal As enuSignals = enuSignals.enuSignalsExit
 
 
     '*****************************
@@ -110,7 +110,7 @@ Public Class Signal
         tSignalData.nExitRecord = -1
 
         ' Default initialization for Exit setting
-        If nType = enumVBAScriptType.Study Then
+        If nType = enumVBAScriptType.enuStop Then
             ' ReDim takes an upper bound, so each array holds nTradeExitRec + 2 elements. For
             ' example, nTradeExitRec 99 gives indices 0..100. ExitLevel and ProfitLevel write at
             ' nRec + 1, so index 0 stays 0. For other script types these arrays stay Nothing.
@@ -120,7 +120,7 @@ Public Class Signal
 
         tSignalData.tAdvisor = New TypeAdvisor
         ' Signal scripts keep Nothing here. ConvertAdvisor then fills -1 for every record.
-        If (nType = enumVBAScriptType.Strategy) Or (nType = enumVBAScriptType.Study) Then
+        If (nType = enumVBAScriptType.enuBoolFunc) Or (nType = enumVBAScriptType.enuStop) Then
             tSignalData.tAdvisor.anLongAdvisor = anLongScore
             tSignalData.tAdvisor.anShortAdvisor = anShortScore
         End If
@@ -362,7 +362,7 @@ Public Class Signal
                 tSignalData = PeekSignalData()
 
                 ' Only signal scripts report a type. Studies and strategies get 0.
-                If tSignalData.nType = enumVBAScriptType.Signal Then
+                If tSignalData.nType = enumVBAScriptType.enuSystem Then
                     Return tSignalData.nSignal
                 End If
 
@@ -377,17 +377,17 @@ Public Class Signal
             ' Assign record's type
             Dim tSignalData As TypeSignalData = PeekSignalData()
 
-            If tSignalData.nType = enumVBAScriptType.Signal Then  ' signal script
+            If tSignalData.nType = enumVBAScriptType.enuSystem Then  ' signal script
                 ' Signals outside the trade's entry..exit record range are dropped without error.
                 ' This setter has no exception handling, so failures propagate to the script.
                 If (tSignalData.oSignals IsNot Nothing) AndAlso (nRec >= tSignalData.nTradeEntryRec) AndAlso (nRec <= tSignalData.nTradeExitRec) Then
                     tSignalData.oSignals.AddSignal(nSignalType, nRec)
                 End If
 
-            ElseIf tSignalData.nType = enumVBAScriptType.Study Then  ' Study Script (not a signal) 
+            ElseIf tSignalData.nType = enumVBAScriptType.enuStop Then  ' Study Script (not a signal) 
                 ' Assign stops...exit signal
 
-                If (nSignalType = enuSignals.Exit) AndAlso ((Not tSignalData.bExitSet) And (nRec >= EntryRecord)) Then ' Setting the first exit signal only
+                If (nSignalType = enuSignals.enuSignalsExit) AndAlso ((Not tSignalData.bExitSet) And (nRec >= EntryRecord)) Then ' Setting the first exit signal only
                     ' The entry must be popped and pushed back, because changing the peeked copy
                     ' would be lost. Only the first Exit at or after EntryRecord is recorded.
                     ' Later ones are ignored because bExitSet is already True.

@@ -219,7 +219,7 @@ Partial Public Module _modIndicators
             intEndIdx = afHigh.Length
 
             If moIndicators.indVolatilityBreakoutRange(intStartIdx, intEndIdx, afHigh, afLow, afClose, _
-                                                        nPeriods, fRange, VtyBreakUpper, VtyBreakLower) = True Then
+                                                        nPeriods, fRange, VtyBreakUpper, VtyBreakLower, Nothing) = True Then
                 ' Only the returned band goes through CleanData.
                 If VTIndi110.CIndicatorLib.CleanData(VtyBreakLower) = False Then
                     _SetVBAFailure(True)
@@ -304,7 +304,7 @@ Partial Public Module _modIndicators
             intEndIdx = afHigh.Length
 
             If moIndicators.indVolatilityBreakoutRange(intStartIdx, intEndIdx, afHigh, afLow, afClose, _
-                                                        nPeriods, fRange, VtyBreakUpper, VtyBreakLower) = True Then
+                                                        nPeriods, fRange, VtyBreakUpper, VtyBreakLower, Nothing) = True Then
                 If VTIndi110.CIndicatorLib.CleanData(VtyBreakUpper) = False Then
                     _SetVBAFailure(True)
                 End If

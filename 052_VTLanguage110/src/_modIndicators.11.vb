@@ -188,7 +188,7 @@ Partial Public Module _modIndicators
         Try
             ' Only futures have seasonality data. afTmp and bIn are filled by the call but not
             ' used.
-            If SymbolData.SymbolType = ZenveLor.enuSymbolType.FUTURES AndAlso moSeasonality.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
+            If SymbolData.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture AndAlso moSeasonality.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
                 ' The CleanData result is ignored here, unlike in Maximum and Minimum, so data it
                 ' rejects does not flag the script.
                 Call VTIndi110.CIndicatorLib.CleanData(afOut)
@@ -223,7 +223,7 @@ Partial Public Module _modIndicators
             moCOTIndex.ParameterValue(0) = CType(nPeriods, Single)
             ' AndAlso means GetEntryFilterData runs only for futures symbols. Any other symbol
             ' type is flagged and gets a zero series.
-            If SymbolData.SymbolType = ZenveLor.enuSymbolType.FUTURES AndAlso moCOTIndex.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
+            If SymbolData.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture AndAlso moCOTIndex.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
                 Call VTIndi110.CIndicatorLib.CleanData(afOut)
             Else
                 Call _SetVBAFailure(True)
@@ -249,7 +249,7 @@ Partial Public Module _modIndicators
         Try
             ' COTNetLongs takes no parameter, so it uses whatever state the shared moNetLongs
             ' already holds.
-            If SymbolData.SymbolType = ZenveLor.enuSymbolType.FUTURES AndAlso moNetLongs.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
+            If SymbolData.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture AndAlso moNetLongs.GetEntryFilterData(SymbolData, moIndicators, afOut, afTmp, bIn) Then
                 Call VTIndi110.CIndicatorLib.CleanData(afOut)
             Else
                 Call _SetVBAFailure(True)
@@ -271,7 +271,7 @@ Partial Public Module _modIndicators
     Public Function MB_AdvanceDeclineLine(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_ADvanceDeclineLine
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuAdvanceDecline
 
         Dim afOut() As Single
         Dim nTmpStart As Integer
@@ -302,7 +302,7 @@ Partial Public Module _modIndicators
     Public Function MB_Above50MA(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_50DayMovAvg
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove50MA
         Dim afOut() As Single
         Dim nTmpStart As Integer
         Dim nTmpEnd As Integer
@@ -327,7 +327,7 @@ Partial Public Module _modIndicators
     Public Function MB_Above150MA(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_150DayMovAvg
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove150MA
 
         Dim afOut() As Single
         Dim nTmpStart As Integer
@@ -354,7 +354,7 @@ Partial Public Module _modIndicators
     Public Function MB_Above200MA(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_200DayMovAvg
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuAbove200MA
         Dim afOut() As Single
         Dim nTmpStart As Integer
         Dim nTmpEnd As Integer
@@ -378,7 +378,7 @@ Partial Public Module _modIndicators
     Public Function MB_HighLowRatio2Week(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_H_L_2Week
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enu2W
         Dim afOut() As Single
         Dim nTmpStart As Integer
         Dim nTmpEnd As Integer
@@ -403,7 +403,7 @@ Partial Public Module _modIndicators
     Public Function MB_HighLowRatio4Week(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_H_L_4Week
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enu4W
         Dim afOut() As Single
         Dim nTmpStart As Integer
         Dim nTmpEnd As Integer
@@ -428,7 +428,7 @@ Partial Public Module _modIndicators
     Public Function MB_TradersIndex(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange, ByVal nPeriods As Integer) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_TRIN
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuTRIN
         Dim afOut() As Single
         Dim afX() As Single
         Dim nTmpStart As Integer
@@ -460,7 +460,7 @@ Partial Public Module _modIndicators
     Public Function MB_BullishPercentIndex(ByVal nExchange As ZenveLor.CIndicatorLibBase.enuMarketBreadthExchange) As Single()
         Dim sNC As String = String.Empty
 
-        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.nMB_BPI
+        Const nIndicator As ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator = ZenveLor.CIndicatorLibBase.enuMarketBreadthIndicator.enuBullishPercentIndex
         Dim afOut() As Single
         Dim nTmpStart As Integer
         Dim nTmpEnd As Integer

@@ -48,7 +48,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthMCO, nExchange, SymbolData, afMB, nLBound, nUBound) = True Then
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMcClellanOscillator, nExchange, SymbolData, afMB, nLBound, nUBound) = True Then
                 ' call the indicator is also one run
                 CleanData(afMB)
                 ' size the data based on size of the underlying data
@@ -104,7 +104,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthMSI, nExchange, SymbolData, afMB, nLBound, nUBound) = True Then
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMcClellanSummationIndex, nExchange, SymbolData, afMB, nLBound, nUBound) = True Then
                 ' call the indicator is also one run
                 CleanData(afMB)
                 ' size the data based on size of the underlying data
@@ -158,7 +158,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthPCRE, CIndicatorLibBase.enuMarketBreadthExchange.enuMBE_Common, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioEquities, CIndicatorLibBase.enuMarketBreadthExchange.enuGlobal, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
              moIndicators.indSimpleMovAvg(nLBound, nUBound, afMB, nPeriods, afMA) Then
                 ' call the indicator is also one run
                 CleanData(afMA)
@@ -207,7 +207,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthPCRI, CIndicatorLibBase.enuMarketBreadthExchange.enuMBE_Common, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioIndexes, CIndicatorLibBase.enuMarketBreadthExchange.enuGlobal, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
              moIndicators.indSimpleMovAvg(nLBound, nUBound, afMB, nPeriods, afMA) Then
                 ' call the indicator is also one run
                 CleanData(afMA)
@@ -256,7 +256,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthPCRT, CIndicatorLibBase.enuMarketBreadthExchange.enuMBE_Common, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuPutCallRatioTotal, CIndicatorLibBase.enuMarketBreadthExchange.enuGlobal, SymbolData, afMB, nLBound, nUBound) = True AndAlso _
              moIndicators.indSimpleMovAvg(nLBound, nUBound, afMB, nPeriods, afMA) Then
 
                 ' call the indicator is also one run
@@ -305,7 +305,7 @@ Partial Public Module _modIndicators
         Try
 
             ' Calc the MB indicator.
-            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuMarketBreadthVIX, CIndicatorLibBase.enuMarketBreadthExchange.enuMBE_Common, SymbolData, afMB, nLBound, nUBound) = True Then
+            If moIndicators.indMarketBreadth(CIndicatorLibBase.enuMarketBreadthIndicator.enuVIX, CIndicatorLibBase.enuMarketBreadthExchange.enuGlobal, SymbolData, afMB, nLBound, nUBound) = True Then
                 ' call the indicator is also one run
                 CleanData(afMB)
                 ' size the data based on size of the underlying data

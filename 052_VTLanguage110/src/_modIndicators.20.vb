@@ -120,7 +120,7 @@ Partial Public Module _modIndicators
     
     Private Function PluginData(ByVal sIndicatorName As String, _
                                 ByVal bLong As Boolean, _
-                                ByVal afParam() As Single) As Single()
+                                ByVal ParamArray afParam() As Single) As Single()
         ' The lookup key is the display name passed in, so it must match the registered indicator
         ' name exactly.
         If CLanguageLib.mcolIndicators.Contains(sIndicatorName) Then
@@ -137,7 +137,7 @@ Partial Public Module _modIndicators
         Return afOutput
     End Function
 
-    Private Function IndicatorData(ByVal sProgID As String, ByVal bLong As Boolean, ByVal afParam() As Single) As Single()
+    Private Function IndicatorData(ByVal sProgID As String, ByVal bLong As Boolean, ByVal ParamArray afParam() As Single) As Single()
         Dim afOutputLong() As Single
         Dim afOutputShort() As Single
         Dim bReversed As Boolean
@@ -217,9 +217,9 @@ Partial Public Module _modIndicators
                 ' atParam must hold at least NumParameters entries. Each slot's declared type
                 ' decides whether sValue or nValue is read from it.
                 For p = 0 To indi.NumParameters - 1
-                    If indi.ParameterType(p) = enuParamType.enuTypeString Then
+                    If indi.ParameterType(p) = enuParamType.enuParamTypeString Then
                         indi.ParameterValueString(p) = atParam(p).sValue
-                    ElseIf indi.ParameterType(p) = enuParamType.enuTypeEnum Then
+                    ElseIf indi.ParameterType(p) = enuParamType.enuParamTypeEnum Then
                         indi.ParameterValueEnum(p) = atParam(p).sValue
                     Else
                         indi.ParameterValue(p) = atParam(p).nValue
@@ -317,7 +317,7 @@ Partial Public Module _modIndicators
             Dim i As Integer
 
             'intraday indicator, error if not
-            Dim tp As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.Daily, 1)
+            Dim tp As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
             'create the time span
             Dim tsAfter As TimeSpan = New TimeSpan(nHourAfter, nMinutesAfter, 0)
@@ -353,7 +353,7 @@ Partial Public Module _modIndicators
             Dim i As Integer
 
             'intraday indicator, error if not
-            Dim tp As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.Daily, 1)
+            Dim tp As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
             'create the time span
             Dim tsBefore As TimeSpan = New TimeSpan(nHourPrior, nMinutePrior, 0)
@@ -545,7 +545,7 @@ Partial Public Module _modIndicators
                 ' below counts bars in the chart's own bar size.
                 Dim tpIntraDay As INSTradePeriodPC = .TradePeriod(.Periodicity, .Compression)
                 'intraday indicator, error if not
-                Dim tpDaily As INSTradePeriodPC = .TradePeriod(enuPeriodicity.Daily, 1)
+                Dim tpDaily As INSTradePeriodPC = .TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
                 'init
                 atDate = .ArrDate
@@ -567,7 +567,7 @@ Partial Public Module _modIndicators
                         afOutput(nBar) = nBar - nStartBar
                     Else
                         'we are dealing with daily data...
-                        afOutput(nBar) = .TBO(nBar) - tpIntraDay.ConvertDateToTBO(dtOpen)
+                        afOutput(nBar) = CType(SymbolData, COTDPBase).TBO(nBar) - tpIntraDay.ConvertDateToTBO(dtOpen)
                     End If
                 Next nBar
             End With

@@ -47,10 +47,10 @@ Partial Public Module _modIndicators
             ' price arrays can give different results for different symbols.
             sec = otdp.GetSymbolObject()
 
-            ' AndAlso means indCommoditySelectionIndex runs only for AllType symbols. Any other
+            ' AndAlso means indCommoditySelectionIndex runs only for future symbols. Any other
             ' type skips the calculation and takes the failure branch, which returns a zero
             ' series.
-            If SymbolData.SymbolType = enuSymbolType.AllType AndAlso _
+            If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso _
                 moIndicators.indCommoditySelectionIndex(nStart, nEnd, afHigh, afLow, _
                     afClose, sec.Margin, sec.PriceFactor, nPeriods, fCommission, adata) Then
 

@@ -534,7 +534,7 @@ Partial Public Module _modIndicators
             ' The reference series is fetched on every call through GetClose. The zero array on
             ' failure is sized from afData, not from the reference series.
             abOK = moIndicators.indRelativeStrength( _
-                    nFirst, nLast, nPeriods, enuUnitType.Percent, _
+                    nFirst, nLast, nPeriods, enuUnitType.enuUnitReturn, _
                     afData, GetClose(sRefSymbol), asngReturn _
             )
 
@@ -592,7 +592,7 @@ Partial Public Module _modIndicators
             Dim nLast As Integer = afData.Length
 
             ' nUnit goes to the library unchanged. The shorter overload always passes
-            ' enuUnitType.Percent here.
+            ' enuUnitType.enuUnitReturn here.
             abOK = moIndicators.indRelativeStrength( _
                     nFirst, nLast, nPeriods, nUnit, _
                     afData, GetClose(sRefSymbol), asngReturn _

@@ -109,6 +109,12 @@ Partial Public Module _modIndicators
         End Set
     End Property
 
+    ' The stored parameters are a copy, so the caller's later changes to its array don't reach them.
+    Private Function CopyParamInfo(ByVal atParam As ParameterInfo()) As ParameterInfo()
+        If atParam Is Nothing Then Return Nothing
+        Return CType(atParam.Clone(), ParameterInfo())
+    End Function
+
     ' ******************************************************************************
     '   Function : _IndicatorLibBase
     '

@@ -402,7 +402,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
     <COTLanguageFunctions> Public Function GetOpen(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
         Dim sNativeStack As String = String.Empty
         Try
-            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.Open)
+            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.enuFieldOpen)
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
         End Try
@@ -420,7 +420,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
     <COTLanguageFunctions> Public Function GetHigh(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
         Dim sNativeStack As String = String.Empty
         Try
-            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.High)
+            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.enuFieldHigh)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -439,7 +439,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
     <COTLanguageFunctions> Public Function GetLow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
         Dim sNativeStack As String = String.Empty
         Try
-            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.Low)
+            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.enuFieldLow)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -458,7 +458,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
     <COTLanguageFunctions> Public Function GetClose(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
         Dim sNativeStack As String = String.Empty
         Try
-            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.Close)
+            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.enuFieldClose)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -477,7 +477,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
     <COTLanguageFunctions> Public Function GetVolume(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
         Dim sNativeStack As String = String.Empty
         Try
-            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.Volume)
+            Return GetData(sSymbol, sCountry, sExchange, -1, enuField.enuFieldVolume)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -678,45 +678,45 @@ Imports oCSignals = ZenveLor.CSignalsBase
 
         Friend Function GetDataArray(ByVal nField As enuField) As Single()
             Select Case nField
-                Case enuField.Open
+                Case enuField.enuFieldOpen
                     Return Me.afOpen
-                Case enuField.High
+                Case enuField.enuFieldHigh
                     Return Me.afHigh
-                Case enuField.Low
+                Case enuField.enuFieldLow
                     Return Me.afLow
-                Case enuField.Close
+                Case enuField.enuFieldClose
                     Return Me.afClose
-                Case enuField.Volume
+                Case enuField.enuFieldVolume
                     Return Me.afVolume
             End Select
         End Function
 
         Friend Function GetDataArrayLastUpdated(ByVal nField As enuField) As DateTime
             Select Case nField
-                Case enuField.Open
+                Case enuField.enuFieldOpen
                     Return Me.dOpenUpdated
-                Case enuField.High
+                Case enuField.enuFieldHigh
                     Return Me.dHighUpdated
-                Case enuField.Low
+                Case enuField.enuFieldLow
                     Return Me.dLowUpdated
-                Case enuField.Close
+                Case enuField.enuFieldClose
                     Return Me.dCloseUpdated
-                Case enuField.Volume
+                Case enuField.enuFieldVolume
                     Return Me.dVolumeUpdated
             End Select
         End Function
 
         Friend Function GetDataArrayDPLastUpdated(ByVal nField As enuField) As DateTime
             Select Case nField
-                Case enuField.Open
+                Case enuField.enuFieldOpen
                     Return Me.dOpenDPUpdated
-                Case enuField.High
+                Case enuField.enuFieldHigh
                     Return Me.dHighDPUpdated
-                Case enuField.Low
+                Case enuField.enuFieldLow
                     Return Me.dLowDPUpdated
-                Case enuField.Close
+                Case enuField.enuFieldClose
                     Return Me.dCloseDPUpdated
-                Case enuField.Volume
+                Case enuField.enuFieldVolume
                     Return Me.dVolumeDPUpdated
             End Select
         End Function
@@ -727,23 +727,23 @@ Imports oCSignals = ZenveLor.CSignalsBase
         ''' </summary>
         Friend Sub SetDataArray(ByVal nField As enuField, ByRef afData() As Single, ByVal dDPUpdated As DateTime)
             Select Case nField
-                Case enuField.Open
+                Case enuField.enuFieldOpen
                     Me.afOpen = afData
                     Me.dOpenUpdated = Date.Now
                     Me.dOpenDPUpdated = dDPUpdated
-                Case enuField.High
+                Case enuField.enuFieldHigh
                     Me.afHigh = afData
                     Me.dHighUpdated = Date.Now
                     Me.dHighDPUpdated = dDPUpdated
-                Case enuField.Low
+                Case enuField.enuFieldLow
                     Me.afLow = afData
                     Me.dLowUpdated = Date.Now
                     Me.dLowDPUpdated = dDPUpdated
-                Case enuField.Close
+                Case enuField.enuFieldClose
                     Me.afClose = afData
                     Me.dCloseUpdated = Date.Now
                     Me.dCloseDPUpdated = dDPUpdated
-                Case enuField.Volume
+                Case enuField.enuFieldVolume
                     Me.afVolume = afData
                     Me.dVolumeUpdated = Date.Now
                     Me.dVolumeDPUpdated = dDPUpdated
@@ -861,15 +861,15 @@ Imports oCSignals = ZenveLor.CSignalsBase
 
             'Get Data from this DP
             Select Case nField
-                Case enuField.Open
+                Case enuField.enuFieldOpen
                     afData = oDPSymbol.ArrOpen
-                Case enuField.High
+                Case enuField.enuFieldHigh
                     afData = oDPSymbol.ArrHigh
-                Case enuField.Low
+                Case enuField.enuFieldLow
                     afData = oDPSymbol.ArrLow
-                Case enuField.Close
+                Case enuField.enuFieldClose
                     afData = oDPSymbol.ArrClose
-                Case enuField.Volume
+                Case enuField.enuFieldVolume
                     afData = oDPSymbol.ArrVolume
                 Case Else
                     ' An unknown field yields an all-zero array sized to the chart.

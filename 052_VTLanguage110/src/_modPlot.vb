@@ -305,9 +305,9 @@ Partial Public Module _modPlot
                 atPlotStructs = .atPlotStructs
             End With
 
-            ' ptNoProperty marks that the caller gave neither colour nor width; the Blue, 1 and
+            ' GivenProperty.None marks that the caller gave neither colour nor width; the Blue, 1 and
             ' solid arguments fill the parameter list.
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.None, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             ' Pop the current frame again instead of pushing the copy read above. The handler sets
             ' _Plotted, which pops and pushes the frame itself, and pushing the stale copy would
@@ -341,8 +341,8 @@ Partial Public Module _modPlot
                 atPlotStructs = .atPlotStructs
             End With
 
-            ' ptColor marks that only the colour came from the caller.
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            ' GivenProperty.Color marks that only the colour came from the caller.
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.Color, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -372,8 +372,8 @@ Partial Public Module _modPlot
                 atPlotStructs = .atPlotStructs
             End With
 
-            ' ptWidth marks that the caller gave both colour and width.
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            ' GivenProperty.ColorWidth marks that the caller gave both colour and width.
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -406,7 +406,7 @@ Partial Public Module _modPlot
             End With
 
             ' bColorArray is False, so no per-bar colour array is started when no colour is given.
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, False, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, False, CPlottableBase.GivenProperty.None, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -437,7 +437,7 @@ Partial Public Module _modPlot
             End With
 
             ' bColorArray is True, so each bar keeps the colour passed with it.
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.Color, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -467,7 +467,7 @@ Partial Public Module _modPlot
                 atPlotStructs = .atPlotStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.Plot, 0, 0, atPlotStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.Plot, 0, 0, atPlotStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -556,7 +556,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -587,7 +587,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -617,7 +617,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -648,7 +648,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, False, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, False, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -678,7 +678,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -708,7 +708,7 @@ Partial Public Module _modPlot
                 atPlotPriceStructs = .atPlotPriceStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotPrice, 0, 0, atPlotPriceStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -738,7 +738,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -769,7 +769,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -799,7 +799,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -830,7 +830,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, False, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, False, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -860,7 +860,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, 1, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -890,7 +890,7 @@ Partial Public Module _modPlot
                 atPlotVolStructs = .atPlotVolStructs
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, ffData, 0, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotVol, 0, 0, atPlotVolStructs)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -913,7 +913,7 @@ Partial Public Module _modPlot
             If Not PeekPlotFlag() Then Exit Sub
 
             ' Trend on the indicator pane, which is drawn against the shared scale arrays.
-            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, System.Drawing.Color.Blue, 1S, enuLineStyle.ssSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.ptNoProperty)
+            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, System.Drawing.Color.Blue, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.None)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -926,7 +926,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, ColorName, 1S, enuLineStyle.ssSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.ptColor)
+            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, ColorName, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.Color)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -939,7 +939,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, ColorName, nWidth, enuLineStyle.ssSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.ptWidth)
+            Call HandleTrend(Name, aFX1, aFY1, aFX2, aFY2, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotTrend, CPlottableBase.GivenProperty.ColorWidth)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -953,7 +953,7 @@ Partial Public Module _modPlot
             If Not PeekPlotFlag() Then Exit Sub
 
             ' Trend on the price pane, which uses that pane's own scale.
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, System.Drawing.Color.Blue, 1S, enuLineStyle.ssSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.ptNoProperty)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, System.Drawing.Color.Blue, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.None)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -966,7 +966,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, 1S, enuLineStyle.ssSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.ptColor)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.Color)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -979,7 +979,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, nWidth, enuLineStyle.ssSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.ptWidth)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotPriceTrend, CPlottableBase.GivenProperty.ColorWidth)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -993,7 +993,7 @@ Partial Public Module _modPlot
             If Not PeekPlotFlag() Then Exit Sub
 
             ' Trend on the volume pane, which uses that pane's own scale.
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, System.Drawing.Color.Blue, 1S, enuLineStyle.ssSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.ptNoProperty)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, System.Drawing.Color.Blue, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.None)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -1006,7 +1006,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, 1S, enuLineStyle.ssSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.ptColor)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, 1S, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.Color)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -1019,7 +1019,7 @@ Partial Public Module _modPlot
         Try
             If Not PeekPlotFlag() Then Exit Sub
 
-            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, nWidth, enuLineStyle.ssSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.ptWidth)
+            Call HandleTrend(Name, FX1, FY1, FX2, FY2, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, enuPlotType.PlotVolTrend, CPlottableBase.GivenProperty.ColorWidth)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
 
             'Display error message and write to error log
@@ -1045,7 +1045,7 @@ Partial Public Module _modPlot
 
             ' The base level for the whole histogram is the last record of afBaseLevel, which must
             ' have at least NumRec entries.
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1077,8 +1077,8 @@ Partial Public Module _modPlot
                 atPlotHist = .atPlotHist
             End With
 
-            ' ptWidth is passed because this overload supplies both colour and width.
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), ColorName, nWidth, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            ' ColorWidth is passed because this overload supplies both colour and width.
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), ColorName, nWidth, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1110,7 +1110,7 @@ Partial Public Module _modPlot
                 atPlotHist = .atPlotHist
             End With
 
-            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), ColorName, 1, enuLineStyle.ssSolid, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            Call HandlePlotInstanceNoBar(oPlottable, sName, afData, afBaseLevel(SymbolData.NumRec - 1), ColorName, 1, enuLineStyle.enuLineStyleSolid, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1141,7 +1141,7 @@ Partial Public Module _modPlot
             End With
 
             ' The per-bar histogram keeps fBaseLevel only from the call that creates the line.
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, System.Drawing.Color.Blue, 1, enuLineStyle.ssSolid, False, CPlottableBase.GivenProperty.ptNoProperty, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, System.Drawing.Color.Blue, 1, enuLineStyle.enuLineStyleSolid, False, CPlottableBase.GivenProperty.None, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1171,7 +1171,7 @@ Partial Public Module _modPlot
                 atPlotHist = .atPlotHist
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, ColorName, nWidth, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptWidth, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, ColorName, nWidth, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.ColorWidth, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1201,7 +1201,7 @@ Partial Public Module _modPlot
                 atPlotHist = .atPlotHist
             End With
 
-            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, ColorName, 1, enuLineStyle.ssSolid, True, CPlottableBase.GivenProperty.ptColor, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
+            Call HandlePlotInstanceWithbar(oPlottable, nBar, sName, fData, fBaseLevel, ColorName, 1, enuLineStyle.enuLineStyleSolid, True, CPlottableBase.GivenProperty.Color, False, enuPlotType.PlotHist, 0, 0, atPlotHist)
 
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
@@ -1996,8 +1996,8 @@ Partial Public Module _modPlot
         End If
 
         Select Case nParam
-            Case CPlottableBase.GivenProperty.ptNoProperty
-                ' Without bResetAll, ptNoProperty does nothing.
+            Case CPlottableBase.GivenProperty.None
+                ' Without bResetAll, None does nothing.
                 If bResetAll Then
                     tPlotStruct.nLineWidth = oPlottable.LineWidth(tPlotStruct.nLineIndex)
                     If nBar = -1 Then
@@ -2007,7 +2007,7 @@ Partial Public Module _modPlot
                     End If
                     tPlotStruct.nLineStyle = oPlottable.LineStyle(tPlotStruct.nLineIndex)
                 End If
-            Case CPlottableBase.GivenProperty.ptColor
+            Case CPlottableBase.GivenProperty.Color
                 If bResetAll Then
                     tPlotStruct.nLineWidth = oPlottable.LineWidth(tPlotStruct.nLineIndex)
                     tPlotStruct.nLineStyle = oPlottable.LineStyle(tPlotStruct.nLineIndex)
@@ -2017,9 +2017,9 @@ Partial Public Module _modPlot
                 Else
                     oPlottable.LineColorChanged(tPlotStruct.nLineIndex) = tPlotStruct.alLineColor(nBar)
                 End If
-            ' ptWidth also pushes the colour, because every overload that supplies a width also
+            ' ColorWidth also pushes the colour, because every overload that supplies a width also
             ' supplies a colour.
-            Case CPlottableBase.GivenProperty.ptWidth
+            Case CPlottableBase.GivenProperty.ColorWidth
                 If bResetAll Then tPlotStruct.nLineStyle = oPlottable.LineStyle(tPlotStruct.nLineIndex)
                 If nBar = -1 Then
                     oPlottable.LineColorChanged(tPlotStruct.nLineIndex) = tPlotStruct.lLineColor
@@ -2029,7 +2029,7 @@ Partial Public Module _modPlot
                 'Limit the width to 10
                 If tPlotStruct.nLineWidth > 10 Then tPlotStruct.nLineWidth = 10
                 oPlottable.LineWidthChanged(tPlotStruct.nLineIndex) = tPlotStruct.nLineWidth
-            Case CPlottableBase.GivenProperty.ptAll
+            Case CPlottableBase.GivenProperty.All
                 If nBar = -1 Then
                     oPlottable.LineColorChanged(tPlotStruct.nLineIndex) = tPlotStruct.lLineColor
                 Else

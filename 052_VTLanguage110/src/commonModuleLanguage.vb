@@ -45,7 +45,6 @@ End Class
 ''' expose.
 ''' </summary>
 <ComClass()> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public Class CCOMDummy
 
 #Region "Constructor"

@@ -9,6 +9,15 @@ Imports ZenveLor
 Public Class CSystemVWAPBounce
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Bounce", "VWAPBounce", "Long when the price dips to the VWAP or a lower band and bounces past the trigger; short when it rallies to the VWAP or an upper band and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(14, New String() {"Boundary", "Boundary Periods", "Band", "Method", "Deviation Periods", "Anchor Size (ATRs)", "Anchor Lookback", "ARM Level (ATRs)", "Cushion Size (ATRs)", "Trigger Distance (ATRs)", "Trigger Time", "ATR Periods", "Deviation Factor", "Plot Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, 1, 0, 1, 20, 1.5, 5, 0.5, 1, 0.5, 5, 14, 1, 1})
+        InitializeDisplaySettings(7, New String() {"Lower Band 1", "Lower Band 2", "Lower Band 3", "VWAP", "Upper Band 1", "Upper Band 2", "Upper Band 3"})
+    End Sub
+
 
     ''' <summary>
     ''' Needs enough bars for both parameter 4, which feeds the band calculation, and parameter 11,
@@ -205,10 +214,10 @@ Public Class CSystemVWAPBounce
                             For nLoopSwitch = 0 To nARMRec.Length - 1
                                 If bLong Then
                                     'Add the Buy Signal
-                                    oSignals.AddSignalToPlot(enuSignals.Buy, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.Price)
+                                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.enuChartZonePricePlot)
                                 Else
                                     'Add the Short Signal
-                                    oSignals.AddSignalToPlot(enuSignals.Short, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.Price)
+                                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.enuChartZonePricePlot)
                                 End If
                             Next
                         End If
@@ -229,10 +238,10 @@ Public Class CSystemVWAPBounce
                 For nLoopSwitch = 0 To nARMRec.Length - 1
                     If bLong Then
                         'Add the Buy Signal
-                        oSignals.AddSignalToPlot(enuSignals.Buy, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.Price)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.enuChartZonePricePlot)
                     Else
                         'Add the Short Signal
-                        oSignals.AddSignalToPlot(enuSignals.Short, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.Price)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nSignalRec(nLoopSwitch), oDP.Close(nSignalRec(nLoopSwitch)), enuPCDChartZone.enuChartZonePricePlot)
                     End If
                 Next
             End If
@@ -542,9 +551,9 @@ Public Class CSystemVWAPBounce
             afY(j, 0) = fValue
             afY(j, 1) = fValue
             If anBox IsNot Nothing Then
-                anBox(j) = CInt(enuOTSystemBoxType.None)
+                anBox(j) = 0
             End If
-            anNumPoints(j) = CInt(enuOTSystemPointType.Line)
+            anNumPoints(j) = 2
             If anStyleIndex IsNot Nothing Then
                 anStyleIndex(j) = CShort(j)
             End If

@@ -9,6 +9,15 @@ Imports ZenveLor
 ''' </remarks>
 Public Class CSystemVWAPMaxReversal
     Inherits CSystemBase
+
+    Public Sub New()
+        InitializeDescription("VWAP Max Reversal", "VWAPMaxRev", "Long when the close crosses up through the third lower VWAP band, short when it crosses down through the third upper band.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(6, New String() {"Boundary", "Boundary Periods", "Method", "Deviation Periods", "Deviation Factor", "Plot Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, 1, 1, 20, 1, 1})
+        InitializeDisplaySettings(7, New String() {"VWAP", "Lower Band 1", "Lower Band 2", "Lower Band 3", "Upper Band 1", "Upper Band 2", "Upper Band 3"})
+    End Sub
     ''' <summary>
     ''' Warmup period of the system
     ''' </summary>
@@ -104,9 +113,9 @@ Public Class CSystemVWAPMaxReversal
             ' crossing. The long test runs first, so a bar meeting both conditions only adds a
             ' long signal.
             If oDP.Close(lInd - 1) < avwapShort(lInd) AndAlso oDP.Close(lInd) > avwapShort(lInd) Then
-                oSignals.AddSignal(enuSignals.enuLong, lInd)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, lInd)
             ElseIf oDP.Close(lInd - 1) > vwapLong2(lInd) AndAlso oDP.Close(lInd) < vwapLong2(lInd) Then
-                oSignals.AddSignal(enuSignals.enuShort, lInd)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, lInd)
             End If
         Next
 

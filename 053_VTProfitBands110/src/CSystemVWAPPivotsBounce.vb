@@ -12,6 +12,15 @@ Imports VelnoMex.modUtility
 Public Class CSystemVWAPPivotsBounce
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Pivots Bounce", "VWAPPivotsBounce", "Long when the price dips to the VWAP or the lower VWAP pivot and bounces past the trigger; short when it rallies to the VWAP or the upper pivot and turns down.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(14, New String() {"Boundary", "Boundary Periods", "Band", "Method", "Deviation Periods", "Anchor Size (ATRs)", "Anchor Lookback", "ARM Level (ATRs)", "Cushion Size (ATRs)", "Trigger Distance (ATRs)", "Trigger Time", "ATR Periods", "Deviation Factor", "Plot Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, 1, 0, 1, 20, 1.5, 5, 0.5, 1, 0.5, 5, 14, 1, 1})
+        InitializeDisplaySettings(3, New String() {"VWAP Pivot", "Lower Pivot", "Upper Pivot"})
+    End Sub
+
     '*******************************************************************************************************************
     '**    Function:   WarmupPeriod()
     '
@@ -83,7 +92,7 @@ Public Class CSystemVWAPPivotsBounce
             If Not CVWAPPivotsIndicator.indVWAPPivots(oDP, oIndicators, 0, oDP.NumRec, oDP.ArrDate, oDP.ArrHigh, _
                                  oDP.ArrLow, oDP.ArrClose, oDP.ArrVolume, CType(CInt(mafParamValue(0) + 1), ZenveLor.enuPeriodicity), _
                                  CInt(mafParamValue(1)), CInt(mafParamValue(3)), CInt(mafParamValue(4)), _
-                                 mafParamValue(12), , afVWAP, afWPHigh, afWPLow) Then Return
+                                 mafParamValue(12), 0, afVWAP, afWPHigh, afWPLow, False, 0, Nothing, Nothing, Nothing, Nothing) Then Return
 
             ' Parameter 2 picks the band. Zero tests both sides against VWAP itself; otherwise
             ' longs test the low pivot band and shorts test the high band. Every call here passes
@@ -273,9 +282,9 @@ Public Class CSystemVWAPPivotsBounce
                             ' signal bar.
                             For nNumSignals = 0 To anARMRec.Length - 1
                                 If bLong Then
-                                    oSignals.AddSignalToPlot(enuSignals.eBuy, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.ePriceChart)
+                                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.enuChartZonePricePlot)
                                 Else
-                                    oSignals.AddSignalToPlot(enuSignals.eSell, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.ePriceChart)
+                                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.enuChartZonePricePlot)
                                 End If
                                 If bPlot Then
                                     '** Anchor Line
@@ -284,7 +293,7 @@ Public Class CSystemVWAPPivotsBounce
                                                 afAnchor1Y, anActive_LineBox, anAnchor1_NumPoints, _
                                                 anActive_LineStyleIndex, anActive_LineColor, _
                                                 aeActive_LineStyle, anActive_LineWidth, _
-                                                nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.eDash), 1, anMaxLine)
+                                                nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
                                     '** Cushion Line
                                     AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
                                                 afCushionValue(nNumSignals), afCushionX, _
@@ -292,7 +301,7 @@ Public Class CSystemVWAPPivotsBounce
                                                 anCushion_LineStyleIndex, anCushion_LineColor, _
                                                 aeCushion_LineStyle, anCushion_LineWidth, _
                                                 nCushion_Index, nLineColor, _
-                                                (ZenveLor.enuLineStyle.eSolid), 1, anMaxLine)
+                                                (ZenveLor.enuLineStyle.enuLineStyleSolid), 1, anMaxLine)
                                 End If
                             Next nNumSignals
                         End If
@@ -304,7 +313,7 @@ Public Class CSystemVWAPPivotsBounce
                             AddPlotLine(nCurLevelStartRec - 1, nCurLevelEndRec, nCurARMVal, afActiveX, _
                                         afActiveY, anActive_LineBox, anActive_NumPoints, _
                                         anActive_LineStyleIndex, anActive_LineColor, aeActive_LineStyle, _
-                                        anActive_LineWidth, nActive_Index, nLineColor, (ZenveLor.enuLineStyle.eDash), 1, anMaxLine)
+                                        anActive_LineWidth, nActive_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
                         End If
 
                         fActive_Level = afBandLevel(nRecIndex)
@@ -324,9 +333,9 @@ Public Class CSystemVWAPPivotsBounce
                                              anSignalRec, afCushionValue, afAnchorValue, nCurARMVal, bReversalSystem) Then
                 For nNumSignals = 0 To anARMRec.Length - 1
                     If bLong Then
-                        oSignals.AddSignalToPlot(enuSignals.eBuy, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.ePriceChart)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.enuChartZonePricePlot)
                     Else
-                        oSignals.AddSignalToPlot(enuSignals.eSell, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.ePriceChart)
+                        oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, anSignalRec(nNumSignals), oDP.Close(anSignalRec(nNumSignals)), enuPCDChartZone.enuChartZonePricePlot)
                     End If
                     If bPlot Then
                         '** Anchor Line
@@ -335,14 +344,14 @@ Public Class CSystemVWAPPivotsBounce
                                     afAnchor1Y, anActive_LineBox, anAnchor1_NumPoints, _
                                     anActive_LineStyleIndex, anActive_LineColor, _
                                     aeActive_LineStyle, anActive_LineWidth, _
-                                    nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.eDash), 1, anMaxLine)
+                                    nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
                         '** Cushion Line
                         AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
                                     afCushionValue(nNumSignals), afCushionX, _
                                     afCushionY, anCushion_LineBox, anCushion_NumPoints, _
                                     anCushion_LineStyleIndex, anCushion_LineColor, _
                                     aeCushion_LineStyle, anCushion_LineWidth, _
-                                    nCushion_Index, nLineColor, (ZenveLor.enuLineStyle.eSolid), 1, anMaxLine)
+                                    nCushion_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleSolid), 1, anMaxLine)
                     End If
                 Next nNumSignals
             End If
@@ -352,7 +361,7 @@ Public Class CSystemVWAPPivotsBounce
                 AddPlotLine(nCurLevelStartRec - 1, nCurLevelEndRec, nCurARMVal, afActiveX, _
                             afActiveY, anActive_LineBox, anActive_NumPoints, _
                             anActive_LineStyleIndex, anActive_LineColor, aeActive_LineStyle, _
-                            anActive_LineWidth, nActive_Index, nLineColor, (ZenveLor.enuLineStyle.eDash), 1, anMaxLine)
+                            anActive_LineWidth, nActive_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
 
                 ' The active group always holds at least the last segment's line, so it is plotted
                 ' without a check. The anchor and cushion groups exist only if a signal was drawn.

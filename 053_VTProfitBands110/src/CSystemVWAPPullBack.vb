@@ -5,6 +5,15 @@ Imports ZenveLor
 Public Class CSystemVWAPPullBack
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Pull Back", "VWAPPullBack", "Long when the volume weighted close of the last bars is under the first or second lower band and a bar dips under that band and closes above it; short the mirror image at the upper bands.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(7, New String() {"Boundary", "Boundary Periods", "Method", "Deviation Periods", "Average Periods", "Deviation Factor", "Hide Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, 1, 1, 20, 10, 1, 0})
+        InitializeDisplaySettings(7, New String() {"VWAP", "Lower Band 1", "Lower Band 2", "Lower Band 3", "Upper Band 1", "Upper Band 2", "Upper Band 3"})
+    End Sub
+
     '----- mafParamValue(0) = Boundary period
     '----- mafParamValue(2) = Method: 1=Standard, 2=Anchored, 3=Price
     '----- mafParamValue(4) = Volume Periods
@@ -189,10 +198,10 @@ Public Class CSystemVWAPPullBack
             ' back above. Long is tested first, so a bar that meets both sides gets only Long.
             If afAVWP(i) < afStdL1(i) AndAlso oDP.Low(i) < afStdL1(i) AndAlso oDP.Close(i) > afStdL1(i) OrElse _
                (afAVWP(i) < afStdL2(i) AndAlso oDP.Low(i) < afStdL2(i) AndAlso oDP.Close(i) > afStdL2(i)) Then
-                Call oSignals.AddSignal(enuSignals.Long, i)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, i)
             ElseIf afAVWP(i) > afStdH1(i) AndAlso oDP.High(i) > afStdH1(i) AndAlso oDP.Close(i) < afStdH1(i) OrElse _
                (afAVWP(i) > afStdH2(i) AndAlso oDP.High(i) > afStdH2(i) AndAlso oDP.Close(i) < afStdH2(i)) Then
-                Call oSignals.AddSignal(enuSignals.Short, i)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, i)
             End If
 
         Next i

@@ -5,6 +5,15 @@ Imports ZenveLor
 Public Class CSystemVWAPReversal
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Reversal", "VWAPReversal", "Long when a bar dips under the chosen lower VWAP band and closes back above it; short when a bar rises over the upper band and closes back below it.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(7, New String() {"Boundary", "Boundary Periods", "Method", "Band", "Deviation Periods", "Deviation Factor", "Hide Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean}, _
+                             New Single() {1, 1, 1, 1, 20, 1, 0})
+        InitializeDisplaySettings(7, New String() {"VWAP", "Lower Band 1", "Lower Band 2", "Lower Band 3", "Upper Band 1", "Upper Band 2", "Upper Band 3"})
+    End Sub
+
     '----- mafParamValue(0) = Boundary period
     '----- mafParamValue(2) = Method: 1=Standard, 2=Anchored, 3=Price
     '----- mafParamValue(3) = Bands: 1=First, 2=Second, 3=Third
@@ -155,21 +164,21 @@ Public Class CSystemVWAPReversal
             ' Short. Long wins when both hold.
             If nBand = 1 Then
                 If (oDP.Low(i) < afStdL1(i) AndAlso oDP.Close(i) > afStdL1(i)) Then
-                    Call oSignals.AddSignal(enuSignals.Long, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsLong, i)
                 ElseIf (oDP.High(i) > afStdH1(i) AndAlso oDP.Close(i) < afStdH1(i)) Then
-                    Call oSignals.AddSignal(enuSignals.Short, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsShort, i)
                 End If
             ElseIf nBand = 2 Then
                 If ((oDP.Low(i) < afStdL2(i) AndAlso oDP.Close(i) > afStdL2(i))) Then
-                    Call oSignals.AddSignal(enuSignals.Long, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsLong, i)
                 ElseIf ((oDP.High(i) > afStdH2(i) AndAlso oDP.Close(i) < afStdH2(i))) Then
-                    Call oSignals.AddSignal(enuSignals.Short, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsShort, i)
                 End If
             ElseIf nBand = 3 Then
                 If ((oDP.Low(i) < afStdL3(i) AndAlso oDP.Close(i) > afStdL3(i))) Then
-                    Call oSignals.AddSignal(enuSignals.Long, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsLong, i)
                 ElseIf ((oDP.High(i) > afStdH3(i) AndAlso oDP.Close(i) < afStdH3(i))) Then
-                    Call oSignals.AddSignal(enuSignals.Short, i)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsShort, i)
                 End If
             Else
                 ' A band other than 1 to 3 leaves the loop on its first pass, so no signals are

@@ -6,6 +6,15 @@ Imports ZenveLor
 Public Class CVWAPBandsIndicator
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Bands", "VWAPBands", "VWAP with one, two and three standard deviations of the distance from it above and below.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(6, New String() {"Boundary", "Boundary Periods", "Method", "Deviation Periods", "Deviation Factor", "Bands"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, 1, 1, 20, 1, 0})
+        InitializeDisplaySettings(7, New String() {"VWAP", "Lower Band 1", "Lower Band 2", "Lower Band 3", "Upper Band 1", "Upper Band 2", "Upper Band 3"})
+    End Sub
+
     ''' History:
     '''  10/06/2008, Created
     ''' -----------------------------------------------------------------------------

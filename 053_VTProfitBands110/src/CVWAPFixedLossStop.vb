@@ -21,6 +21,17 @@ Imports VelnoMex
 Public Class CVWAPFixedLossStop
     Inherits CStopBase
 
+    Private Const MODULE_NAME As String = "CVWAPFixedLossStop."
+
+    Public Sub New()
+        InitializeDescription("VWAP Fixed Loss Stop", "VWAPFixedLoss", "Loss stop a cushion of ATRs beyond the VWAP band the entry came from, fixed at its value on the entry bar.")
+        InitializeParameters(7, New String() {"Boundary", "Boundary Periods", "Method", "Deviation Periods", "Cushion (ATRs)", "ATR Periods", "Deviation Factor"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, _
+                             New Single() {1, 1, 1, 20, 1, 14, 1})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Stop"})
+    End Sub
+
     ''' <summary>
     ''' Sets a fixed stop at the entry bar from the VWAP bands plus a volatility cushion. It then
     ''' scans from the entry bar to the current exit bar for the first bar that reaches the stop.
@@ -55,7 +66,7 @@ Public Class CVWAPFixedLossStop
             ' An ATR period of zero or less ends the calculation only for the DOLLAR unit. Other
             ' units go on with it.
             If mafParamValue(5) <= 0 Then
-                If mnUnit = enuPriceUnit.DOLLAR Then Exit Sub
+                If mnUnit = enuPriceUnit.enuPriceUnitPoints Then Exit Sub
             End If
 
             Dim anBoundary() As Integer = Nothing
@@ -101,7 +112,7 @@ Public Class CVWAPFixedLossStop
                 ' If no stop can be found then exit it in the entry bar.
                 tExitInfo.nExitBar = lEntryRec
                 ' Marked with the same exit signal as a stop hit.
-                tExitInfo.nSigExit = enuStops.BAND_STOP_ATR
+                tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                 Exit Sub
             End If
 
@@ -145,7 +156,7 @@ Public Class CVWAPFixedLossStop
                     ' unchanged.
                     If LClose(lStartRec) <= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lStartRec
-                        tExitInfo.nSigExit = enuStops.BAND_STOP_ATR
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
 
@@ -157,7 +168,7 @@ Public Class CVWAPFixedLossStop
 
                     If HClose(lStartRec) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lStartRec
-                        tExitInfo.nSigExit = enuStops.BAND_STOP_ATR
+                        tExitInfo.nSigExit = enuStops.enuStopFixedLoss
                         Exit Sub
                     End If
 
@@ -207,7 +218,7 @@ Public Class CVWAPFixedLossStop
 
             If oDP.NumRec <= 0 Then Exit Sub
             If mafParamValue(5) <= 0 Then
-                If mnUnit = enuPriceUnit.DOLLAR Then Exit Sub
+                If mnUnit = enuPriceUnit.enuPriceUnitPoints Then Exit Sub
             End If
 
             ' Get the VWAP Extension Band data and plot it
@@ -300,11 +311,11 @@ Public Class CVWAPFixedLossStop
 
                 Dim sReturn As String
                 Select Case mnUnit
-                    Case enuPriceUnit.TICKS
+                    Case enuPriceUnit.enuPriceUnitPip
                         sReturn = "Fixed Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.PERCENT : sReturn = "Fixed Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.DOLLAR : sReturn = "Fixed Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.POINTS : sReturn = "Fixed Loss Stop based on VWAP bands"
+                    Case enuPriceUnit.enuPriceUnitPercent : sReturn = "Fixed Loss Stop based on VWAP bands"
+                    Case enuPriceUnit.enuPriceUnitPoints : sReturn = "Fixed Loss Stop based on VWAP bands"
+                    Case enuPriceUnit.enuPriceUnitPoints : sReturn = "Fixed Loss Stop based on VWAP bands"
                     Case Else : sReturn = "Fixed Loss Stop based on VWAP bands"
                 End Select
 

@@ -10,6 +10,17 @@ Imports ZenveLor
 Public Class CVWAPIndicator
     Inherits CIndicatorBase
 
+    Private Const MODULE_NAME As String = "CVWAPIndicator."
+
+    Public Sub New()
+        InitializeDescription("VWAP", "VWAP", "Volume weighted average price of the typical price, restarted at each new boundary period.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(2, New String() {"Boundary", "Boundary Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, 1})
+        InitializeDisplaySettings(1, New String() {"VWAP"})
+    End Sub
+
     ''' -----------------------------------------------------------------------------
     ''' Function:   WarmupPeriod
     ''' 

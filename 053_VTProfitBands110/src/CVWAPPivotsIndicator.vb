@@ -14,6 +14,15 @@ Imports VTProfitBands110.CVWAPBandsIndicator
 Public Class CVWAPPivotsIndicator
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Pivots", "VWAPPivots", "The VWAP and its first bands at the end of each boundary period, held as levels through the next period.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceEnvelope)
+        InitializeParameters(7, New String() {"Boundary", "Boundary Periods", "Method", "Deviation Periods", "Deviation Factor", "Band", "Levels"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
+                             New Single() {1, 1, 1, 20, 1, 4, 5})
+        InitializeDisplaySettings(3, New String() {"VWAP Pivot", "Lower Pivot", "Upper Pivot"})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
         Dim nWarmupPeriod As Integer

@@ -13,6 +13,15 @@ Imports VTProfitBands110.CVWAPBandsIndicator
 Public Class CVWAPProfitStop
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("VWAP Profit Stop", "VWAPProfit", "Profit target a cushion of ATRs short of the chosen VWAP band on the far side of the trade, following the band bar by bar.")
+        InitializeParameters(8, New String() {"Boundary", "Boundary Periods", "Method", "Band", "Deviation Periods", "Deviation Factor", "Cushion (ATRs)", "ATR Periods"}, _
+                             New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, _
+                             New Single() {1, 1, 1, 1, 20, 1, 0.5, 14})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitATR, False, True, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+        InitializeDisplaySettings(1, New String() {"Target"})
+    End Sub
+
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, _
                                 ByVal oDP As CNSDPBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
@@ -36,7 +45,7 @@ Public Class CVWAPProfitStop
             End If
 
             'check that the correct ATR Period information exists
-            If (mafParamValue(7) <= 0 AndAlso mnUnit = enuPriceUnit.Dollars) Then
+            If (mafParamValue(7) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitPoints) Then
                 Exit Sub
             End If
 
@@ -120,7 +129,7 @@ Public Class CVWAPProfitStop
             End If
 
             'check that the correct ATR Period information exists
-            If (mafParamValue(7) <= 0 AndAlso mnUnit = enuPriceUnit.Dollars) Then
+            If (mafParamValue(7) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitPoints) Then
                 Exit Sub
             End If
 
@@ -203,7 +212,7 @@ Public Class CVWAPProfitStop
             ' If the chosen band was not produced, the trade ends on its entry bar.
             If bExitNow = True Then
                 tExitInfo.nExitBar = lEntryRec
-                tExitInfo.nSigExit = enuStops.eVProfit
+                tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                 Exit Sub
             End If
         End If
@@ -236,7 +245,7 @@ Public Class CVWAPProfitStop
                         oPlot.PlotPricePolyLine(anRecsForPlot, afValsForPlot, nRecsForPlotCount, manLineColor(0), manLineStyle(0), manLineWidth(0))
                     End If
                     tExitInfo.nExitBar = j
-                    tExitInfo.nSigExit = enuStops.eVProfit
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     nRecsForPlotCount = 0
                     Exit Sub
                 End If
@@ -257,7 +266,7 @@ Public Class CVWAPProfitStop
                         oPlot.PlotPricePolyLine(anRecsForPlot, afValsForPlot, nRecsForPlotCount, manLineColor(0), manLineStyle(0), manLineWidth(0))
                     End If
                     tExitInfo.nExitBar = j
-                    tExitInfo.nSigExit = enuStops.eVProfit
+                    tExitInfo.nSigExit = enuStops.enuStopFixedProfit
                     nRecsForPlotCount = 0
                     Exit Sub
                 End If
@@ -273,13 +282,13 @@ Public Class CVWAPProfitStop
 
                 ' Every unit returns the same text.
                 Select Case mnUnit
-                    Case enuPriceUnit.ATRn
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return "Profit Target Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.IdxPriceAbs
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Profit Target Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.Dollars
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Profit Target Loss Stop based on VWAP bands"
-                    Case enuPriceUnit.PriceRel
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return "Profit Target Loss Stop based on VWAP bands"
                     Case Else
                         Return "Profit Target Loss Stop based on VWAP bands"

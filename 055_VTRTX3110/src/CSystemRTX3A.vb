@@ -9,6 +9,12 @@ Imports QuareRo
 Public Class CSystemRTX3A
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("RTX-3 A", "RTX3A", "Two RSI peak systems, a 6-period one with levels 20 and 80 and a 4-period one with levels 5 and 95, signalling together.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
     ''' <summary>
     ''' Returns 6 whatever afMaxParm holds, the same as the enterer's first parameter.
     ''' </summary>
@@ -86,7 +92,7 @@ Public Class CSystemRTX3A
             For i = 0 To oSignalsEx.NumberOfSignals - 1
                 lRecordNumber = oSignalsEx.ArrRecordNumbers(i)
                 fPrice = oDP.Close(lRecordNumber)
-                Call oSignalsEx.AddSignalToPlot(oSignalsEx.ArrSignals(i), lRecordNumber, fPrice, enuPCDChartZone.PCD_TOP)
+                Call oSignalsEx.AddSignalToPlot(oSignalsEx.ArrSignals(i), lRecordNumber, fPrice, enuPCDChartZone.enuChartZonePricePlot)
             Next i
 
         End If

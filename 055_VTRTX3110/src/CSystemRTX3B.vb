@@ -8,6 +8,12 @@ Imports ZenveLor
 Public Class CSystemRTX3B
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("RTX-3 B", "RTX3B", "Long when the 9-period CCI crosses above zero, short when it crosses below.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
         Dim NativeCodeErrorText As String = String.Empty
@@ -74,13 +80,13 @@ Public Class CSystemRTX3B
         ' a crossing; for example, -5, 0, 3 gives no buy.
         For i = lFirstValidRec + 1 To lEndRec
             If afCCI(i - 1) > 0 And afCCI(i) < 0 Then 'sell signal
-                Call oSignals.AddSignal(enuSignals.SELL_SIGNAL, i)
+                Call oSignals.AddSignal(enuSignals.enuSignalsShort, i)
                 ' Markers go 20 points away from the CCI line: above it for a sell, below it for a
                 ' buy.
-                If bPlot Then Call oSignals.AddSignalToPlot(enuSignals.SELL_SIGNAL, i, afCCI(i) + 20, enuPCDChartZone.PCD_NEW1)
+                If bPlot Then Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afCCI(i) + 20, enuPCDChartZone.enuChartZonePlot1)
             ElseIf afCCI(i - 1) < 0 And afCCI(i) > 0 Then 'buy signal
-                Call oSignals.AddSignal(enuSignals.BUY_SIGNAL, i)
-                If bPlot Then Call oSignals.AddSignalToPlot(enuSignals.BUY_SIGNAL, i, afCCI(i) - 20, enuPCDChartZone.PCD_NEW1)
+                Call oSignals.AddSignal(enuSignals.enuSignalsLong, i)
+                If bPlot Then Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afCCI(i) - 20, enuPCDChartZone.enuChartZonePlot1)
             End If
         Next i
 

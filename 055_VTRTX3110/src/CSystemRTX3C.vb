@@ -9,6 +9,12 @@ Imports QuareRo
 Public Class CSystemRTX3C
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("RTX-3 C", "RTX3C", "Two RSI crossover systems and a trix-momentum peak system, with a long when the low returns into a 5-bar Donchian channel after touching its bottom and a short when the high returns after touching its top.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
     ''' <summary>
     ''' Returns 9 whatever afMaxParm holds, the same as the enterer's first parameter.
     ''' </summary>
@@ -114,11 +120,11 @@ Public Class CSystemRTX3C
                 ' the bottom.
                 If (afLow(lRec - 1) <= afDCBottom(lRec - 1)) And (afLow(lRec) > afDCBottom(lRec)) And (afClose(lRec) > fBuyPrice) Then
 
-                    Call oSignals.AddSignal(enuSignals.BUY_SIGNAL, lRec)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
 
                 ElseIf (afHigh(lRec - 1) >= afDCTop(lRec - 1)) And (afHigh(lRec) < afDCTop(lRec)) And (afClose(lRec) < fSellPrice) Then
 
-                    Call oSignals.AddSignal(enuSignals.SELL_SIGNAL, lRec)
+                    Call oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
 
                 End If
 
@@ -134,7 +140,7 @@ Public Class CSystemRTX3C
             For i = 0 To oSignalsEx.NumberOfSignals - 1
                 lRecordNumber = oSignalsEx.ArrRecordNumbers(i)
                 fPrice = oDP.Close(lRecordNumber)
-                Call oSignalsEx.AddSignalToPlot(oSignalsEx.ArrSignals(i), lRecordNumber, fPrice, enuPCDChartZone.PCD_TOP)
+                Call oSignalsEx.AddSignalToPlot(oSignalsEx.ArrSignals(i), lRecordNumber, fPrice, enuPCDChartZone.enuChartZonePricePlot)
             Next i
 
         End If

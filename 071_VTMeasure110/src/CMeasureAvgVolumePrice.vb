@@ -2,8 +2,7 @@
 ''' Indicator whose per-bar value is the mean of volume times close over the 15 bars before the
 ''' requested record.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("F6301A8F-4A63-49A6-B5B4-E0CCBED8E2BA", "FB640C1F-C507-4D91-BF98-DEEA407290EB"), _
- System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<Microsoft.VisualBasic.ComClass("F6301A8F-4A63-49A6-B5B4-E0CCBED8E2BA", "FB640C1F-C507-4D91-BF98-DEEA407290EB")> _
 Public Class CMeasureAvgVolumePrice
     Inherits ZenveLor.CMeasurementBase
 

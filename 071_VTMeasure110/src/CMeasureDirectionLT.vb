@@ -2,8 +2,7 @@
 ''' Long-term trend change indicator built on a MACD histogram with fast 30, slow 55 and signal 12.
 ''' Each value is divided by close and then by a full scale that depends on the bar interval.
 ''' </summary>
-<Microsoft.VisualBasic.ComClass("C04C6349-1E4C-46C2-B9BF-59FA204E81AB", "4356D1AD-92C0-46EE-95C5-F7B3126852CF"), _
- System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<Microsoft.VisualBasic.ComClass("C04C6349-1E4C-46C2-B9BF-59FA204E81AB", "4356D1AD-92C0-46EE-95C5-F7B3126852CF")> _
 Public Class CMeasureDirectionLT
     Inherits ZenveLor.CMeasurementBase
 

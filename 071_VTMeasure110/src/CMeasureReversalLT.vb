@@ -16,9 +16,7 @@ Imports Microsoft.VisualBasic
 ''' last two bars while moving steadily in the crossing direction. On every other bar the value is
 ''' 0.
 ''' </summary>
-<Guid("BE0BCBCF-A124-4723-9961-53684562A307"), _
-  ClassInterface(ClassInterfaceType.None), _
-  ComClass("BE0BCBCF-A124-4723-9961-53684562A307", "91B0BC55-B334-4C93-92C9-14AF4199AAFD")> _
+<ComClass("BE0BCBCF-A124-4723-9961-53684562A307", "91B0BC55-B334-4C93-92C9-14AF4199AAFD")> _
 Public Class CMeasureReversalLT
     Inherits CMeasurementBase
 

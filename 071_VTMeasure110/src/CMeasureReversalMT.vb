@@ -14,9 +14,7 @@ Imports System.Runtime.InteropServices
 ''' CMeasureReversalLT with shorter periods and its own divisors. It differs only in the constants
 ''' and in GetFullScale.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-    Guid("6B520FB9-3D6B-4C10-9AB1-590E2F98FB68"), _
-   ComClass("6B520FB9-3D6B-4C10-9AB1-590E2F98FB68", "B18FBCC5-0478-4097-B546-C48E13FA364E")> _
+<ComClass("6B520FB9-3D6B-4C10-9AB1-590E2F98FB68", "B18FBCC5-0478-4097-B546-C48E13FA364E")> _
 Public Class CMeasureReversalMT
     Inherits CMeasurementBase
 

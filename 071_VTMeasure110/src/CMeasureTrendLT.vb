@@ -194,7 +194,7 @@ Imports VelnoMex
     ''' Shared so the medium-term class can draw with its own lengths and scale. Nothing is drawn if
     ''' the MACD fails.
     ''' </summary>
-    Public Shared Sub Plot(ByVal nSLOW As Integer, ByVal nFAST As Integer, ByVal fFullScale As Single, ByVal nLineColor As Integer, ByVal nLineStyle As ZenveLor.enuLineStyle, ByVal nLineWidth As Short, ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotExBase)
+    Public Overloads Shared Sub Plot(ByVal nSLOW As Integer, ByVal nFAST As Integer, ByVal fFullScale As Single, ByVal nLineColor As Integer, ByVal nLineStyle As ZenveLor.enuLineStyle, ByVal nLineWidth As Short, ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotExBase)
         Dim sNativeInfo As String = String.Empty
         Try
             Dim afValues(oDP.NumRec - 1) As Single

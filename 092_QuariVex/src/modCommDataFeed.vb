@@ -51,6 +51,16 @@ Public Module modCommDataFeed
         enuSignals
         enuOmniVestPublisher
         enuTradingGame
+        ' The names the service clients log in with, by the servers their replies list: 035's
+        ' analytics, 094's OmniVest, 098's signals and trading game, 101's trading simulator, and
+        ' the strategy runner's (004 through 098) automatic and uploaded strategies.
+        dmCharts = enuAnalytics
+        gdmDeltas = enuOmniVest
+        enuFTQuotes = enuSignals
+        enuVFTrade = enuTradingGame
+        eVTNuggets = enuTradingGame
+        dmAuto = enuOmniVestPublisher
+        dmFreeForm = enuOmniVestPublisher
     End Enum
 
     ' 97

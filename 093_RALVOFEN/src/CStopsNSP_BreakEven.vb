@@ -6,6 +6,13 @@ Imports System.Runtime.InteropServices
 Public Class CStopsNSP_BreakEven
     Inherits ZenveLor.CStopBase
 
+    Public Sub New()
+        InitializeDescription("NSP-31 Break Even Stop", "NSP Break Even", "Once price reaches the threshold, holds the stop at a set distance from entry; the threshold and stop are in the stop's unit.")
+        InitializeParameters(4, New String() {"Threshold", "Stop", "ATR Period", "Maximum Bars"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {2, 0.5, 14, 0})
+        InitializeDisplaySettings(2, New String() {"Stop", "Threshold"})
+        InitializeStop(False, True, ZenveLor.enuPriceUnit.enuPriceUnitPercent, True, True, True, ZenveLor.INSStops.enuEntryCalcOptions.enuEntry, True)
+    End Sub
+
     ''' <summary>
     ''' Returns the absolute stop price and passes the absolute threshold price back through
     ''' fThresHold, both rounded to the tick size. mafParamValue(0) is the threshold distance, (1)
@@ -21,7 +28,7 @@ Public Class CStopsNSP_BreakEven
 
         Dim fStopLevel As Single
 
-        If mnUnit = ZenveLor.enuPriceUnit.ATR Then
+        If mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
             Dim fATR As Single = oDP.ATREx(lEntryRec, CInt(mafParamValue(2)))
             ' If the ATR is not a finite positive number, fixed fractions of the entry are used
             ' instead: the threshold sits 20% away and the stop 1% away.
@@ -33,11 +40,11 @@ Public Class CStopsNSP_BreakEven
                 fStopLevel = fEntryValue * 0.01F
             End If
 
-        ElseIf mnUnit = ZenveLor.enuPriceUnit.Percent Then
+        ElseIf mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPercent Then
             fThresHold = fEntryValue * mafParamValue(0) / 100
             fStopLevel = fEntryValue * mafParamValue(1) / 100
 
-        ElseIf (mnUnit = ZenveLor.enuPriceUnit.Pip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.FX) Then
+        ElseIf (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Then
             fThresHold = mafParamValue(0) * CSng(oDP.ProfitData.Pip)
             fStopLevel = mafParamValue(1) * CSng(oDP.ProfitData.Pip)
 
@@ -96,7 +103,7 @@ Public Class CStopsNSP_BreakEven
 
             ' An ATR stop with a period of zero or less has no distance to compute, so nothing is
             ' drawn. The same guard is used in every calculation method.
-            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.ATR Then
+            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
@@ -146,12 +153,12 @@ Public Class CStopsNSP_BreakEven
                 ' OpenNextBar keeps the entry price supplied with the trade. The other options
                 ' read it from the bars.
                 Select Case mnEntryCalcOption
-                    Case ZenveLor.INSStops.enuEntryCalcOptions.OpenNextBar
-                    Case ZenveLor.INSStops.enuEntryCalcOptions.Open
+                    Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
+                    Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                         fEntryPrice = oDP.Open(lEnterCandleRange)
-                    Case ZenveLor.INSStops.enuEntryCalcOptions.ClosePrevBar
+                    Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                         fEntryPrice = oDP.Close(lEnterCandleRange - 1)
-                    Case ZenveLor.INSStops.enuEntryCalcOptions.Extreme
+                    Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
                         If bTradeLong Then
                             fEntryPrice = oDP.Low(lEnterCandleRange - 1)
                         Else
@@ -237,17 +244,17 @@ Public Class CStopsNSP_BreakEven
                 Exit Sub
             End If
 
-            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.ATR Then
+            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
             Select Case mnEntryCalcOption
-                Case ZenveLor.INSStops.enuEntryCalcOptions.OpenNextBar
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Open
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.ClosePrevBar
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Extreme
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
@@ -269,7 +276,7 @@ Public Class CStopsNSP_BreakEven
                 fPriceDiff = fEntryValue - fStopLevel
             End If
 
-            If mnUnit = ZenveLor.enuPriceUnit.ATR Then
+            If mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
 
                 Dim fATR As Single = oDP.ATREx(lEntryRec, CInt(mafParamValue(2)))
 
@@ -278,11 +285,11 @@ Public Class CStopsNSP_BreakEven
                     mafParamValue(1) = fPriceDiff / fATR
                 End If
 
-            ElseIf mnUnit = ZenveLor.enuPriceUnit.Percent Then
+            ElseIf mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPercent Then
                 ' Single division does not throw: an entry of zero yields infinity or NaN here.
                 mafParamValue(1) = 100 * fPriceDiff / fEntryValue
 
-            ElseIf (mnUnit = ZenveLor.enuPriceUnit.Pip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.FX) Then
+            ElseIf (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Then
                 mafParamValue(1) = fPriceDiff / CSng(oDP.ProfitData.Pip)
 
             Else
@@ -316,17 +323,17 @@ Public Class CStopsNSP_BreakEven
                 Exit Sub
             End If
 
-            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.ATR Then
+            If mafParamValue(2) <= 0 AndAlso mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub
             End If
 
             Select Case mnEntryCalcOption
-                Case ZenveLor.INSStops.enuEntryCalcOptions.OpenNextBar
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Open
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.ClosePrevBar
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Extreme
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
                     If bLong Then
                         fEntryValue = oDP.Low(lEntryRec - 1)
                     Else
@@ -339,7 +346,7 @@ Public Class CStopsNSP_BreakEven
 
             Dim fPriceDiff As Single = CSng(IIf(bLong, fStopLevel - fEntryValue, fEntryValue - fStopLevel))
 
-            If mnUnit = ZenveLor.enuPriceUnit.ATR Then
+            If mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
 
                 Dim fATR As Single = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(2)))
 
@@ -348,10 +355,10 @@ Public Class CStopsNSP_BreakEven
 
                 End If
 
-            ElseIf mnUnit = ZenveLor.enuPriceUnit.Percent Then
+            ElseIf mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPercent Then
                 mafParamValue(0) = 100 * fPriceDiff / fEntryValue
 
-            ElseIf (mnUnit = ZenveLor.enuPriceUnit.Pip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.FX) Then
+            ElseIf (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Then
                 mafParamValue(0) = fPriceDiff / CSng(oDP.ProfitData.Pip)
 
             Else
@@ -386,7 +393,7 @@ Public Class CStopsNSP_BreakEven
                 Exit Sub
             End If
 
-            If (mafParamValue(2) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.ATR) Then
+            If (mafParamValue(2) <= 0) AndAlso (mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR) Then
                 Exit Sub
             End If
 
@@ -437,12 +444,12 @@ Public Class CStopsNSP_BreakEven
             End If
 
             Select Case mnEntryCalcOption
-                Case ZenveLor.INSStops.enuEntryCalcOptions.OpenNextBar
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Open
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                     fEntryValue = oDP.Open(lEntryRec)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.ClosePrevBar
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                     fEntryValue = oDP.Close(lEntryRec - 1)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.Extreme
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
                         fEntryValue = oDP.High(lEntryRec - 1)
@@ -469,7 +476,7 @@ Public Class CStopsNSP_BreakEven
                             ' nExitBar changes only on a hit. If no bar reaches the stop, the exit
                             ' found earlier stands.
                             tExitInfo.nExitBar = lSIndex
-                            tExitInfo.nSigExit = ZenveLor.enuStops.BreakevenPLoss
+                            tExitInfo.nSigExit = ZenveLor.enuStops.enuStopBreakEven
                             Exit For
                         End If
 
@@ -493,7 +500,7 @@ Public Class CStopsNSP_BreakEven
                         If (aDPHigh(lSIndex) >= tExitInfo.fCurrentLossLevel) Then
 
                             tExitInfo.nExitBar = lSIndex
-                            tExitInfo.nSigExit = ZenveLor.enuStops.BreakevenPLoss
+                            tExitInfo.nSigExit = ZenveLor.enuStops.enuStopBreakEven
                             Exit For
 
                         End If
@@ -530,19 +537,19 @@ Public Class CStopsNSP_BreakEven
                 ' The text shows the raw parameter values with the unit's name. No conversion to
                 ' price is done.
                 Select Case mnUnit
-                    Case ZenveLor.enuPriceUnit.Point
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPoints
                         sTemp = "Break even stop with a threshold of " & mafParamValue(0).ToString & _
                      " points, and a stop of " & mafParamValue(1).ToString & " points."
 
-                    Case ZenveLor.enuPriceUnit.Percent
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPercent
                         sTemp = "Break even stop with a threshold of " & mafParamValue(0).ToString & _
                      " percent, and a stop of " & mafParamValue(1).ToString & " percent."
 
-                    Case ZenveLor.enuPriceUnit.ATR
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitATR
                         sTemp = "Break even stop with a threshold of " & mafParamValue(0).ToString & _
                      " ATR, and a stop of " & mafParamValue(1).ToString & " ATR."
 
-                    Case ZenveLor.enuPriceUnit.Pip
+                    Case ZenveLor.enuPriceUnit.enuPriceUnitPip
                         sTemp = "Break even stop with a threshold of " & mafParamValue(0).ToString & _
                      " PIP, and a stop of " & mafParamValue(1).ToString & " PIP."
                 End Select

@@ -11,6 +11,13 @@ Imports ZenveLor
 Public Class CStopsNSP_TrailingProfit
   Inherits CStopBase
 
+  Public Sub New()
+    InitializeDescription("NSP-31 Trailing Profit Stop", "NSP Trailing Profit", "Once price reaches the threshold past the entry bar, trails the stop a set distance behind the lows (long) or highs (short).")
+    InitializeParameters(4, New String() {"Threshold", "Stop", "ATR Period", "Maximum Bars"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {2, 1, 14, 0})
+    InitializeDisplaySettings(2, New String() {"Trailing Stop", "Initial Stop"})
+    InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, True)
+  End Sub
+
   Public Overrides Sub CalculateExit(ByVal bLong As Boolean, _
         ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, _
         ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
@@ -29,7 +36,7 @@ Public Class CStopsNSP_TrailingProfit
       ' Entry bar 0 is refused because bar lEntryRec - 1 is read below. An ATR unit with a
       ' non-positive param 2 is also refused, which leaves tExitInfo untouched.
       If lEntryRec <= 0 Then Exit Sub
-      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       ' With mbActive set, the stop is armed from entry; otherwise it waits for the threshold. If
       ' no bar hits the stop, nExitBar and nSigExit stay as passed in.
@@ -68,12 +75,12 @@ Public Class CStopsNSP_TrailingProfit
       ' The reference value feeds Percent stops and the ATR fallback in GetStop. FixedAmount keeps
       ' the caller's value.
       Select Case mnEntryCalcOption
-        Case INSStops.enuEntryCalcOptions.FixedAmount 'Do nothing for Fixed Amount
-        Case INSStops.enuEntryCalcOptions.CurrentOpen
+        Case INSStops.enuEntryCalcOptions.enuEntry 'Do nothing for Fixed Amount
+        Case INSStops.enuEntryCalcOptions.enuOpen
           fEntryValue = oDP.Open(lEntryRec)
-        Case INSStops.enuEntryCalcOptions.PreviousClose
+        Case INSStops.enuEntryCalcOptions.enuClose
           fEntryValue = oDP.Close(lEntryRec - 1)
-        Case INSStops.enuEntryCalcOptions.UseEntryPrice
+        Case INSStops.enuEntryCalcOptions.enuHighLow
           If bLong Then
             fEntryValue = oDP.Low(lEntryRec - 1)
           Else
@@ -99,7 +106,7 @@ Public Class CStopsNSP_TrailingProfit
           If tExitInfo.bActive Then
             If afExitLowPrice(lBar) <= tExitInfo.fCurrentLossLevel Then
               tExitInfo.nExitBar = lBar
-              tExitInfo.nSigExit = enuStops.TrailingStop
+              tExitInfo.nSigExit = enuStops.enuStopProfitTrail
               Exit For
             End If
           ElseIf Not tExitInfo.bActive Then
@@ -126,7 +133,7 @@ Public Class CStopsNSP_TrailingProfit
           If tExitInfo.bActive Then
             If afExitHighPrice(lBar) >= tExitInfo.fCurrentLossLevel Then
               tExitInfo.nExitBar = lBar
-              tExitInfo.nSigExit = enuStops.TrailingStop
+              tExitInfo.nSigExit = enuStops.enuStopProfitTrail
               Exit For
             End If
           ElseIf Not tExitInfo.bActive Then
@@ -164,7 +171,7 @@ Public Class CStopsNSP_TrailingProfit
 
       If lEntryRec <= 0 Then Exit Sub
       If fStopLevel <= 0 Then Exit Sub
-      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       If mbUseClosePrice Then
         afHighPrice = oDP.ArrClose
@@ -175,12 +182,12 @@ Public Class CStopsNSP_TrailingProfit
       End If
 
       Select Case mnEntryCalcOption
-        Case INSStops.enuEntryCalcOptions.FixedAmount
-        Case INSStops.enuEntryCalcOptions.CurrentOpen
+        Case INSStops.enuEntryCalcOptions.enuEntry
+        Case INSStops.enuEntryCalcOptions.enuOpen
           fEntryValue = oDP.Open(lEntryRec)
-        Case INSStops.enuEntryCalcOptions.PreviousClose
+        Case INSStops.enuEntryCalcOptions.enuClose
           fEntryValue = oDP.Close(lEntryRec - 1)
-        Case INSStops.enuEntryCalcOptions.UseEntryPrice
+        Case INSStops.enuEntryCalcOptions.enuHighLow
           If bLong Then
             fEntryValue = oDP.Low(lEntryRec - 1)
           Else
@@ -194,15 +201,15 @@ Public Class CStopsNSP_TrailingProfit
         fCushion = GetCushion(lEntryRec, lEndRec, afHighPrice, fStopLevel, bLong)
       End If
 
-      If mnUnit = enuPriceUnit.ATR Then
+      If mnUnit = enuPriceUnit.enuPriceUnitATR Then
         fATR = oDP.ATREx(lEntryRec, mafParamValue(2))
         If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
           mafParamValue(1) = fCushion / fATR
         End If
-      ElseIf mnUnit = enuPriceUnit.Percent Then
+      ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
         ' A zero entry value makes this Single division give infinity or NaN rather than throw.
         mafParamValue(1) = 100 * fCushion / fEntryValue
-      ElseIf mnUnit = enuPriceUnit.Pip AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+      ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
         mafParamValue(1) = fCushion / CSng(oDP.ProfitData.Pip)
       Else
         mafParamValue(1) = fCushion
@@ -226,15 +233,15 @@ Public Class CStopsNSP_TrailingProfit
 
       If lEntryRec <= 0 Then Exit Sub
       If fStopLevel <= 0 Then Exit Sub
-      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       Select Case mnEntryCalcOption
-        Case INSStops.enuEntryCalcOptions.FixedAmount
-        Case INSStops.enuEntryCalcOptions.CurrentOpen
+        Case INSStops.enuEntryCalcOptions.enuEntry
+        Case INSStops.enuEntryCalcOptions.enuOpen
           fEntryValue = oDP.Open(lEntryRec)
-        Case INSStops.enuEntryCalcOptions.PreviousClose
+        Case INSStops.enuEntryCalcOptions.enuClose
           fEntryValue = oDP.Close(lEntryRec - 1)
-        Case INSStops.enuEntryCalcOptions.UseEntryPrice
+        Case INSStops.enuEntryCalcOptions.enuHighLow
           If bLong Then
             fEntryValue = oDP.Low(lEntryRec - 1)
           Else
@@ -244,14 +251,14 @@ Public Class CStopsNSP_TrailingProfit
 
       fCushion = CSng(IIf(bLong, fStopLevel - fEntryValue, fEntryValue - fStopLevel))
 
-      If mnUnit = enuPriceUnit.ATR Then
+      If mnUnit = enuPriceUnit.enuPriceUnitATR Then
         fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
         If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
           mafParamValue(0) = fCushion / fATR
         End If
-      ElseIf mnUnit = enuPriceUnit.Percent Then
+      ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
         mafParamValue(0) = 100 * fCushion / fEntryValue
-      ElseIf mnUnit = enuPriceUnit.Pip AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+      ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
         mafParamValue(0) = fCushion / CSng(oDP.ProfitData.Pip)
       Else
         mafParamValue(0) = fCushion
@@ -279,7 +286,7 @@ Public Class CStopsNSP_TrailingProfit
     Dim fStop As Single
     Dim fATR As Single
 
-    If mnUnit = enuPriceUnit.ATR Then
+    If mnUnit = enuPriceUnit.enuPriceUnitATR Then
       fATR = oDP.ATREx(lEntryRec, mafParamValue(2))
       ' An ATR outside the finite positive range falls back to 1% of the entry value instead of
       ' scaling by it.
@@ -288,9 +295,9 @@ Public Class CStopsNSP_TrailingProfit
       Else
         fStop = fEntryValue * 0.01F
       End If
-    ElseIf mnUnit = enuPriceUnit.Percent Then
+    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
       fStop = fEntryValue * fValue / 100
-    ElseIf mnUnit = enuPriceUnit.Pip AndAlso oDP.SymbolType = enuSymbolType.Forex Then
+    ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip AndAlso oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
       fStop = fValue * CSng(oDP.ProfitData.Pip)
     Else
       fStop = fValue
@@ -333,7 +340,7 @@ Public Class CStopsNSP_TrailingProfit
       Dim bReturn As Boolean
 
       If oDP.NumRec <= 0 Then Exit Sub
-      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.ATR Then Exit Sub
+      If mafParamValue(2) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
       If mbUseClosePrice Then
         afHighPrice = oDP.ArrClose
@@ -359,13 +366,13 @@ Public Class CStopsNSP_TrailingProfit
         End If
 
         Select Case mnEntryCalcOption
-          Case INSStops.enuEntryCalcOptions.FixedAmount
+          Case INSStops.enuEntryCalcOptions.enuEntry
             'Do nothing for Fixed Amount
-          Case INSStops.enuEntryCalcOptions.CurrentOpen
+          Case INSStops.enuEntryCalcOptions.enuOpen
             fEntryPrice = oDP.Open(lEntryBar)
-          Case INSStops.enuEntryCalcOptions.PreviousClose
+          Case INSStops.enuEntryCalcOptions.enuClose
             fEntryPrice = oDP.Close(lEntryBar - 1)
-          Case INSStops.enuEntryCalcOptions.UseEntryPrice
+          Case INSStops.enuEntryCalcOptions.enuHighLow
             If bLong Then
               fEntryPrice = oDP.Low(lEntryBar - 1)
             Else
@@ -452,13 +459,13 @@ Public Class CStopsNSP_TrailingProfit
       Try
         Dim sSummary As String
         Select Case mnUnit
-          Case enuPriceUnit.Point
+          Case enuPriceUnit.enuPriceUnitPoints
             sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString() & " points, and a stop of " & mafParamValue(1).ToString() & " points."
-          Case enuPriceUnit.Percent
+          Case enuPriceUnit.enuPriceUnitPercent
             sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString() & " percent, and a stop of " & mafParamValue(1).ToString() & " percent."
-          Case enuPriceUnit.ATR
+          Case enuPriceUnit.enuPriceUnitATR
             sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString() & " ATR, and a stop of " & mafParamValue(1).ToString() & " ATR."
-          Case enuPriceUnit.Pip
+          Case enuPriceUnit.enuPriceUnitPip
             sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString() & " PIP, and a stop of " & mafParamValue(1).ToString() & " PIP."
         End Select
         Return sSummary

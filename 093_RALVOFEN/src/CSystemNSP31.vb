@@ -22,6 +22,31 @@ Public Class CSystemNSP31
   Private moTrendlines As CPatternTrendlines
 
   ''' <summary>
+  ''' The parameters are the CCI's, the trendlines' editable ones, then Short Above and Long Below;
+  ''' the lines the CCI's, the trendlines' and the pivots'.
+  ''' </summary>
+  Public Sub New()
+    Dim tSysParms As modTALNERIASystemUtils.structParms
+    Dim tSysLines As modTALNERIASystemUtils.structLines
+    Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing
+    Dim afMin() As Single = Nothing, afMax() As Single = Nothing
+
+    moInd = New VTIndi110.CCCI
+    moTrendlines = New CPatternTrendlines
+    modTALNERIASystemUtils.PrepTALNERIAParms(mfCENTER_VALUE, mfLOWEST_VALUE, mfHIGHEST_VALUE, mfINCREMENT_VALUE, mfSHORT_ABOVE, mfLONG_BELOW, mnNumSystemParms, mnNumSystemLines, tSysParms, tSysLines)
+    mnSystemParms = moInd.NumParameters + moTrendlines.NumUserParms
+    mnSystemLines = moInd.NumLines + moTrendlines.NumLines
+
+    InitializeDescription("NSP-31", "NSP31", "Trendline breaks of the CCI: buys when the CCI breaks up through a falling trendline below Long Below, sells when it breaks down through a rising one above Short Above.")
+    InitializeSystem(enuSystemClass.enuSystemClassPattern)
+    InitializeParameters(modTALNERIASystemUtils.LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax), asName, anType, afValue)
+    InitializeParameterDisplaySettings(afMin, afMax)
+    Dim asLineName(mnSystemLines + mnNumSystemLines - 1) As String, aoLineColor(mnSystemLines + mnNumSystemLines - 1) As System.Drawing.Color, anLineStyle(mnSystemLines + mnNumSystemLines - 1) As enuLineStyle
+    modTALNERIASystemUtils.LoadLines(moInd, moTrendlines, asLineName.Length, asLineName, aoLineColor, anLineStyle, tSysLines)
+    InitializeDisplaySettings(asLineName.Length, asLineName, aoLineColor, anLineStyle, Nothing)
+  End Sub
+
+  ''' <summary>
   ''' The CCI is computed over all bars, so values before nStartRec exist. Signals are run, filtered
   ''' and recorded only within nStartRec to nEndRec. If the indicator call returns False, nothing is
   ''' recorded.

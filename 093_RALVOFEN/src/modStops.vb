@@ -36,7 +36,7 @@ Module modStops
     
         ' get indexes of buy and sell stops using a GAP parameter
         Dim oOTDP As COTDPBase = oDP
-        Dim oCalculations As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.dtZigZagPeakTroughIndex, nTerm, afSwing)
+        Dim oCalculations As CCalculationsBase = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, nTerm, afSwing)
         ' Each entry is the bar index of the latest peak (anBuy, read with High) or trough
         ' (anSell, read with Low) known at that record. The loop below reads both by record
         ' number, so each must hold at least NumRec entries.

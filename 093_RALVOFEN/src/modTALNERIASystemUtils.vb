@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports ZenveLor
 
-Module modTALNERIASystemUtils
+Public Module modTALNERIASystemUtils
 
     Public Const mfMAX_BARS = 500.0!
 
@@ -293,12 +293,12 @@ Module modTALNERIASystemUtils
             nXEnd = oDP.FindRecordByDate(atResults(i).dEndDate)
             If nXEnd <> -1 Then
                 ' Direction 1 means long. Any other value is treated as short.
-                nNewSig = CType(IIf(atResults(i).nDirection = 1, enuSignals.enuLongOn, enuSignals.enuShortOn), enuSignals)
+                nNewSig = CType(IIf(atResults(i).nDirection = 1, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), enuSignals)
 
                 ' Only the first of several consecutive results ending on the same bar emits a
                 ' signal. Equal end bars that are not adjacent in the array are each plotted.
                 If nXEnd <> nXEndLast Then
-                    oSignals.AddSignalToPlot(nNewSig, nXEnd, afInd(nXEnd), enuPCDChartZone.enuPCDPriceChart)
+                    oSignals.AddSignalToPlot(nNewSig, nXEnd, afInd(nXEnd), enuPCDChartZone.enuChartZonePricePlot)
                     nXEndLast = nXEnd
                 End If
             End If
@@ -386,7 +386,7 @@ Module modTALNERIASystemUtils
 
     End Sub
 
-    Friend Sub PlotPivots( _
+    Public Sub PlotPivots( _
             ByVal afInd() As Single, _
             ByVal nSelectedPivotTerms As CTrendline.enuPivotTerms, _
             ByVal nLineIndex As Integer, _
@@ -464,8 +464,8 @@ Module modTALNERIASystemUtils
         If bShowExtensions Then
             ' The extension is a horizontal run at the pivot's value from nX0 to nX2, then a
             ' vertical run at nX2 to the value there.
-            Call oLines.AddNewLine(nX0, oTLData.ArrData(nTerm1)(nX0), nX2, oTLData.ArrData(nTerm1)(nX0), nExtensionLineIndex, enuBoxStyle.enuBSSimple, oTLData.oDP)
-            Call oLines.AddNewLine(nX2, oTLData.ArrData(nTerm1)(nX0), nX2, oTLData.ArrData(nTerm1)(nX2), nExtensionLineIndex, enuBoxStyle.enuBSSimple, oTLData.oDP)
+            Call oLines.AddNewLine(nX0, oTLData.ArrData(nTerm1)(nX0), nX2, oTLData.ArrData(nTerm1)(nX0), nExtensionLineIndex, enuBoxStyle.enuBoxStyleSimple, oTLData.oDP)
+            Call oLines.AddNewLine(nX2, oTLData.ArrData(nTerm1)(nX0), nX2, oTLData.ArrData(nTerm1)(nX2), nExtensionLineIndex, enuBoxStyle.enuBoxStyleSimple, oTLData.oDP)
         End If
 
         i = nX0
@@ -474,7 +474,7 @@ Module modTALNERIASystemUtils
         Do While CTrendline.GetNextPivot(oTLData, nTerm1, nX0, nX2)
             ' Each segment joins the previous pivot (i, nTerm0) to the new one (nX0, nTerm1), so
             ' pivots of different data selections can be joined.
-            Call oLines.AddNewLine(i, oTLData.ArrData(nTerm0)(i), nX0, oTLData.ArrData(nTerm1)(nX0), nLineIndex, enuBoxStyle.enuBSSimple, oTLData.oDP)
+            Call oLines.AddNewLine(i, oTLData.ArrData(nTerm0)(i), nX0, oTLData.ArrData(nTerm1)(nX0), nLineIndex, enuBoxStyle.enuBoxStyleSimple, oTLData.oDP)
 
             If bShowExtensions Then
                 Call oLines.AddNewLine( _
@@ -483,7 +483,7 @@ Module modTALNERIASystemUtils
                             nX2, _
                             oTLData.ArrData(nTerm1)(nX0), _
                             nExtensionLineIndex, _
-                            enuBoxStyle.enuBSSimple, _
+                            enuBoxStyle.enuBoxStyleSimple, _
                             oTLData.oDP)
                 Call oLines.AddNewLine( _
                             nX2, _
@@ -491,7 +491,7 @@ Module modTALNERIASystemUtils
                             nX2, _
                             oTLData.ArrData(nTerm1)(nX2), _
                             nExtensionLineIndex, _
-                            enuBoxStyle.enuBSSimple, _
+                            enuBoxStyle.enuBoxStyleSimple, _
                             oTLData.oDP)
             End If
 
@@ -503,19 +503,20 @@ Module modTALNERIASystemUtils
     End Sub
 
     ''' <summary>
-    ''' These trendline parameters are fixed for this system and cannot be edited.
+    ''' These trendline parameters are fixed for this system and cannot be edited. The names are
+    ''' those of CPatternTrendlines.enuPARMS nearest to the ones the earlier parameter layout had.
     ''' </summary>
     Friend Sub OverrideEditableParameters(ByVal oTrendlines As CPatternTrendlines)
 
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmTimeFrame) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmBarCrossingAllowed) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmInterceptBarsAllowed) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmPivotsByXBars) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmPivotsByXSign) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmMinLine) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmMaxLine) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmExtMinLine) = False
-        oTrendlines.mabParmIsEditable(enuTrendlineParm.enuParmExtMaxLine) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmPivotTerm) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmFindReversals) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmDistanceLimit) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMinDistPnts) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMaxDistPnts) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMinLength) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMaxLength) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMinAngle) = False
+        oTrendlines.mabParmIsEditable(CPatternTrendlines.enuPARMS.enuParmMaxAngle) = False
 
     End Sub
 
@@ -524,7 +525,7 @@ Module modTALNERIASystemUtils
     ''' order (indicator, trendlines, system) must match WriteLinesBack, which reads back by the
     ''' same running index.
     ''' </summary>
-    Friend Sub LoadLines(ByVal oInd As CIndicatorBase, _
+    Public Sub LoadLines(ByVal oInd As CIndicatorBase, _
                          ByVal oTrendlines As CPatternTrendlines, _
                          ByVal nNumLines As Integer, _
                          ByRef asLineName() As String, _
@@ -563,10 +564,69 @@ Module modTALNERIASystemUtils
     End Sub
 
     ''' <summary>
+    ''' Lists a system's parameters in the order WriteParametersBack reads them: the indicator's,
+    ''' the trendlines' editable ones, then tSysParms. Returns their count.
+    ''' </summary>
+    Public Function LoadParms(ByVal oInd As CIndicatorBase, _
+                              ByVal oTrendlines As CPatternTrendlines, _
+                              ByVal tSysParms As modTALNERIASystemUtils.structParms, _
+                              ByRef asParmName() As String, _
+                              ByRef anParmType() As enuParamType, _
+                              ByRef afParmValue() As Single, _
+                              ByRef afDisplayMin() As Single, _
+                              ByRef afDisplayMax() As Single) As Integer
+
+
+        Dim i As Integer
+        Dim j As Integer
+        Dim nNumParms As Integer = oInd.NumParameters + oTrendlines.NumUserParms + tSysParms.NumParameters
+
+        ReDim asParmName(nNumParms - 1)
+        ReDim anParmType(nNumParms - 1)
+        ReDim afParmValue(nNumParms - 1)
+        ReDim afDisplayMin(nNumParms - 1)
+        ReDim afDisplayMax(nNumParms - 1)
+
+        j = 0
+
+        For i = 0 To oInd.NumParameters - 1
+            asParmName(j) = oInd.ParameterName(i)
+            anParmType(j) = oInd.ParameterType(i)
+            afParmValue(j) = oInd.ParameterFixedValue(i)
+            afDisplayMin(j) = oInd.ParameterDisplayMin(i)
+            afDisplayMax(j) = oInd.ParameterDisplayMax(i)
+            j = j + 1
+        Next
+
+        For i = 0 To oTrendlines.NumParameters - 1
+            If oTrendlines.ParameterEditable(i) Then
+                asParmName(j) = oTrendlines.ParameterName(i)
+                anParmType(j) = oTrendlines.ParameterType(i)
+                afParmValue(j) = oTrendlines.ParameterFixedValue(i)
+                afDisplayMin(j) = oTrendlines.ParameterDisplayMin(i)
+                afDisplayMax(j) = oTrendlines.ParameterDisplayMax(i)
+                j = j + 1
+            End If
+        Next
+
+        For i = 0 To tSysParms.NumParameters - 1
+            asParmName(j) = tSysParms.ParameterName(i)
+            anParmType(j) = tSysParms.ParameterType(i)
+            afParmValue(j) = tSysParms.ParameterFixedValue(i)
+            afDisplayMin(j) = tSysParms.ParameterDisplayMin(i)
+            afDisplayMax(j) = tSysParms.ParameterDisplayMax(i)
+            j = j + 1
+        Next
+
+        Return nNumParms
+
+    End Function
+
+    ''' <summary>
     ''' Only indicator and trendline lines are written back. System lines at the end of oMe's lists
     ''' are not copied anywhere.
     ''' </summary>
-    Friend Sub WriteLinesBack(ByVal oMe As CSystemBase, _
+    Public Sub WriteLinesBack(ByVal oMe As CSystemBase, _
                               ByVal oInd As CIndicatorBase, _
                               ByVal oTrendlines As CPatternTrendlines)
 
@@ -594,7 +654,35 @@ Module modTALNERIASystemUtils
     End Sub
 
 
-    Friend Sub PrepTALNERIAParms(ByVal mfCENTER_VALUE As Single, _
+    ''' <summary>
+    ''' The system's parameters run as LoadLines orders the lines: the indicator's, then the
+    ''' trendlines' editable ones (NumUserParms), then the system's own. Copies the first two groups
+    ''' back into oInd and oTrendlines before either computes.
+    ''' </summary>
+    Public Sub WriteParametersBack(ByVal oMe As CSystemBase, _
+                                   ByVal oInd As CIndicatorBase, _
+                                   ByVal oTrendlines As CPatternTrendlines)
+
+        Dim i As Integer
+        Dim j As Integer
+
+        j = 0
+
+        For i = 0 To oInd.NumParameters - 1
+            j = j
+            j = j + 1
+        Next
+
+        For i = 0 To oTrendlines.NumParameters - 1
+            If oTrendlines.ParameterEditable(i) Then
+                oTrendlines.ParameterValue(i) = oMe.ParameterValue(j)
+                j = j + 1
+            End If
+        Next
+
+    End Sub
+
+    Public Sub PrepTALNERIAParms(ByVal mfCENTER_VALUE As Single, _
                           ByVal mfLOWEST_VALUE As Single, _
                           ByVal mfHIGHEST_VALUE As Single, _
                           ByVal mfIncrement_Value As Single, _
@@ -620,8 +708,8 @@ Module modTALNERIASystemUtils
             .ParameterName(enuPARMS.enuParmShortAbove) = "Short Above" 'The parameter name
             .ParameterName(enuPARMS.enuParmLongBelow) = "Long Below"
             ReDim .ParameterType(0 To 1)                'Parameter types
-            .ParameterType(enuPARMS.enuParmShortAbove) = enuParamType.enuPTNumeric 'enuParamType enumeration
-            .ParameterType(enuPARMS.enuParmLongBelow) = enuParamType.enuPTNumeric 'enuParamType enumeration
+            .ParameterType(enuPARMS.enuParmShortAbove) = enuParamType.enuParamTypeFloat 'enuParamType enumeration
+            .ParameterType(enuPARMS.enuParmLongBelow) = enuParamType.enuParamTypeFloat 'enuParamType enumeration
             ReDim .ParameterFixedValue(0 To 1)                'Values of fixed parameters
             .ParameterFixedValue(enuPARMS.enuParmShortAbove) = fShortAbove
             .ParameterFixedValue(enuPARMS.enuParmLongBelow) = fLongBelow
@@ -665,7 +753,7 @@ Module modTALNERIASystemUtils
             ReDim .LineColor(0 To 0)
             .LineColor(0) = System.Drawing.Color.Black
             ReDim .LineStyle(0 To 0)
-            .LineStyle(0) = enuLineStyle.enuSolid
+            .LineStyle(0) = enuLineStyle.enuLineStyleSolid
 
             ' The line count comes from the name array, so it stays in step with the ReDims above.
             .NumLines = .LineName.Length

@@ -77,7 +77,7 @@ Friend Class CCrystalUtils
 
       ' The renderer here reads no layout to name the report's tables: the data set's tables,
       ' named as the report reads them, become its tables (stubs/CrystalDecisions).
-      '.SetDataSource(oDataset)
+      .SetDataSource(oDataset)
 
       ' Subreport tables are bound separately from the main report's tables. Tables are matched to
       ' DataSet tables by name, and tables with no match keep their current source.

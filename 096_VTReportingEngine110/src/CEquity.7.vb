@@ -102,7 +102,7 @@ Partial Public Class CEquity
     ''' The user's limits on a run (percent values for the drawdown and the worst trade).
     ''' </summary>
     Private Shared Function ConstraintsMet(ByVal oParameters As CEquityParameters, ByVal oStat As CEquityStatistics) As Boolean
-        If False AndAlso oParameters.bWorstDrawdown AndAlso (oStat.fMaxDrawDownPercent * 100 > oParameters.fWorstDrawdown) Then Return False
+        If oParameters.bWorstDrawdown AndAlso (oStat.fMaxDrawDownPercent * 100 > oParameters.fWorstDrawdown) Then Return False
         If oParameters.bWorstTrade AndAlso (oStat.fLargestLossPercent * 100 > oParameters.fWorstTrade) Then Return False
         If oParameters.bProfitFactor AndAlso (oStat.fProfitFactor < oParameters.fProfitFactor) Then Return False
         If oParameters.bReturnDrawdownRatio AndAlso (oStat.fReturnDrawDownRatio < oParameters.fReturnDrawdownRatio) Then Return False
@@ -165,7 +165,7 @@ Partial Public Class CEquity
                 nOrder += 1
             Loop
 
-            MarkToMarket(adSimDates(nDate), colDPs, colDPKeys, oDPManager, oSignalWatch, oParameters, colEntriesBySymbol, oEquity, nLogRecord)
+            MarkToMarket(adSimDates(nDate), colDPs, colDPKeys, colEntriesBySymbol, oEquity, nLogRecord)
             oSimulation.AdjustEquity(oEquity)
             oEquity.afEquity(nDate) = CSng(oEquity.dCurrentEquity)
             If oEquity.dCurrentEquity > 0 Then
@@ -373,7 +373,6 @@ Partial Public Class CEquity
     ''' or one No Positions line.
     ''' </summary>
     Private Sub MarkToMarket(ByVal dDate As Date, ByVal colDPs As SortedList(Of String, CNSDPBase), ByVal colDPKeys As Dictionary(Of String, String), _
-                             ByVal oDPManager As IOTDPMgr, ByVal oSignalWatch As IOTSignalWatch, ByVal oParameters As CEquityParameters, _
                              ByVal colEntriesBySymbol As SortedList(Of String, CEntryDetails), ByVal oEquity As CEquityRunDetails, ByRef nLogRecord As Integer)
         Dim oDP As CNSDPBase
         Dim nRec As Integer

@@ -4,6 +4,12 @@ Imports ZenveLor
 Public Class CSystemRTBreakaway
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("RT Breakaway", "RTBreakaway", "Trades the breakout of a support or resistance line that spans more than five bars, when the 12-bar range over the average bar range stayed under the maximum and no opening gap of two ATRs came in the last 12 bars.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(0, "Maximum Range/Volatility", enuParamType.enuParamTypeFloat, 4)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim strNativeStack As String = String.Empty
         Try
@@ -62,11 +68,11 @@ Public Class CSystemRTBreakaway
 
                         ' Buy maps to LongEntry and Sell maps to ShortEntry. Other directions add
                         ' nothing.
-                        If aPatterns(lRecordIndex).nDirection = CPatternBase.enuSignalSign.Buy Then
-                            oSignals.AddSignalToPlot(enuSignals.LongEntry, lEndIndex)
+                        If aPatterns(lRecordIndex).nDirection = CPatternBase.enuSignalSign.enuLong Then
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lEndIndex, oDP.Close(lEndIndex), enuPCDChartZone.enuChartZonePricePlot)
 
-                        ElseIf aPatterns(lRecordIndex).nDirection = CPatternBase.enuSignalSign.Sell Then
-                            oSignals.AddSignalToPlot(enuSignals.ShortEntry, lEndIndex)
+                        ElseIf aPatterns(lRecordIndex).nDirection = CPatternBase.enuSignalSign.enuShort Then
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lEndIndex, oDP.Close(lEndIndex), enuPCDChartZone.enuChartZonePricePlot)
 
                         End If
                     End If

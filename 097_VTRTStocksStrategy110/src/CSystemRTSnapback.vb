@@ -6,6 +6,12 @@ Imports VelnoMex
 Public Class CSystemRTSnapback
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("RT Snapback", "RTSnapback", "Takes the 9-period RSI crossover signals at levels 30 and 70 when the 12-bar range over the average bar range was above the minimum and no opening gap of two ATRs came in the last 12 bars.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, "Minimum Range/Volatility", enuParamType.enuParamTypeFloat, 6)
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim strNativeStack As String = String.Empty
         Try
@@ -56,11 +62,11 @@ Public Class CSystemRTSnapback
 
                         ' Only LongEntry and ShortEntry candidates are copied to the plot. Any
                         ' other signal kind is dropped.
-                        If oSigs.ArrSignals(lRecordIndex) = enuSignals.LongEntry Then
-                            oSignals.AddSignalToPlot(enuSignals.LongEntry, lRecordNumber)
+                        If oSigs.ArrSignals(lRecordIndex) = enuSignals.enuSignalsLong Then
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lRecordNumber, oDP.Close(lRecordNumber), enuPCDChartZone.enuChartZonePricePlot)
 
-                        ElseIf oSigs.ArrSignals(lRecordIndex) = enuSignals.ShortEntry Then
-                            oSignals.AddSignalToPlot(enuSignals.ShortEntry, lRecordNumber)
+                        ElseIf oSigs.ArrSignals(lRecordIndex) = enuSignals.enuSignalsShort Then
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lRecordNumber, oDP.Close(lRecordNumber), enuPCDChartZone.enuChartZonePricePlot)
 
                         End If
                     End If

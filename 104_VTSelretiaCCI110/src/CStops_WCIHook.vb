@@ -5,6 +5,13 @@ Imports ZenveLor
 Public Class CStops_WCIHook
     Inherits ZenveLor.CStopBase
 
+    Public Sub New()
+        InitializeDescription("WCI Hook Stop", "WCI Hook", "Exits a long once the CCI falls the hook size below its highest value since entry, a short once it rises that far above its lowest.")
+        InitializeParameters(2, New String() {"CCI Periods", "Hook Size"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {14, 40})
+        InitializeDisplaySettings(0)
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 #Region "Summary"
     Public Overrides ReadOnly Property Summary() As String
         Get
@@ -13,10 +20,10 @@ Public Class CStops_WCIHook
             Try
                 Dim startValue As Single = ParameterValue(0)
                 Select Case Unit
-                    Case enuPriceUnit.PERCENT : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " percent."
-                    Case enuPriceUnit.ATR : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " ATR."
-                    Case enuPriceUnit.POINT : sSum1 = "Sample stop with a stop of " & Format(startValue) & " points."
-                    Case enuPriceUnit.PIP : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " PIP."
+                    Case enuPriceUnit.enuPriceUnitPercent : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " percent."
+                    Case enuPriceUnit.enuPriceUnitATR : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " ATR."
+                    Case enuPriceUnit.enuPriceUnitPoints : sSum1 = "Sample stop with a stop of " & Format(startValue) & " points."
+                    Case enuPriceUnit.enuPriceUnitPip : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " PIP."
                 End Select
                 sSum = sSum1
             Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), tempSource)

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CStops_WCITCCIintoCCI
     Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("WCI TCCI Into CCI Stop", "WCI TCCI", "Exits when the shorter (turbo) CCI crosses the CCI against the trade while the CCI is still on the trade's side of zero.")
+        InitializeParameters(2, New String() {"CCI Periods", "TCCI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {14, 6})
+        InitializeDisplaySettings(0)
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
     'NAME: Sample Stop
     'DESCRIPTION: Sample Stop code only.
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
@@ -77,7 +84,7 @@ Public Class CStops_WCITCCIintoCCI
                         'IMPLEMENTATION SPECIFIC:  Test Criteria for Long stop condition "reverse signal to the short"
                         'Return the found exit bar which generates exit bar.
                         tExitInfo.nExitBar = nExitRec
-                        tExitInfo.nSigExit = enuStops.ssReverse
+                        tExitInfo.nSigExit = enuStops.enuStopReversing
                         Exit Sub
                     End If
                 Next
@@ -92,7 +99,7 @@ Public Class CStops_WCITCCIintoCCI
                         'IMPLEMENTATION SPECIFIC:  Test Criteria for Short stop condition "reverse signal to the long"
                         'Return the found exit bar which generates exit bar.
                         tExitInfo.nExitBar = nExitRec
-                        tExitInfo.nSigExit = enuStops.ssReverse
+                        tExitInfo.nSigExit = enuStops.enuStopReversing
                         Exit Sub
                     End If
                 Next
@@ -133,13 +140,13 @@ Public Class CStops_WCITCCIintoCCI
                 ' A Unit outside these four cases leaves sReturn as Nothing, and Nothing is
                 ' returned.
                 Select Case Unit
-                    Case enuPriceUnit.puPoint
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sReturn = "Sample stop with a stop of " & Format(fValue, "") & " points."
-                    Case enuPriceUnit.puPercent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sReturn = "Sample Stop with a stop of " & Format(fValue, "") & " percent."
-                    Case enuPriceUnit.puATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sReturn = "Sample Stop with a stop of " & Format(fValue, "") & " ATR."
-                    Case enuPriceUnit.puPIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sReturn = "Sample Stop with a stop of " & Format(fValue, "") & " PIP."
                 End Select
 

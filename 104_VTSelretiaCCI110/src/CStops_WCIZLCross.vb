@@ -5,6 +5,13 @@ Imports ZenveLor
 Public Class CStops_WCIZLCross
     Inherits ZenveLor.CStopBase
 
+    Public Sub New()
+        InitializeDescription("WCI Zero Line Cross Stop", "WCI ZLC", "Exits a long when the CCI crosses down through zero, a short when it crosses up through it.")
+        InitializeParameters(1, New String() {"CCI Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(0)
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, False, False, False, INSStops.enuEntryCalcOptions.enuEntry, False)
+    End Sub
+
 #Region "Summary"
     ''' <summary>
     ''' Text summary of the stop. If Unit matches none of the four cases, or a filtered exception is
@@ -17,10 +24,10 @@ Public Class CStops_WCIZLCross
             Try
                 Dim startValue As Single = ParameterValue(0)
                 Select Case Unit
-                    Case enuPriceUnit.PERCENT : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " percent."
-                    Case enuPriceUnit.ATR : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " ATR."
-                    Case enuPriceUnit.POINT : sSum1 = "Sample stop with a stop of " & Format(startValue) & " points."
-                    Case enuPriceUnit.PIP : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " PIP."
+                    Case enuPriceUnit.enuPriceUnitPercent : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " percent."
+                    Case enuPriceUnit.enuPriceUnitATR : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " ATR."
+                    Case enuPriceUnit.enuPriceUnitPoints : sSum1 = "Sample stop with a stop of " & Format(startValue) & " points."
+                    Case enuPriceUnit.enuPriceUnitPip : sSum1 = "Sample Stop with a stop of " & Format(startValue) & " PIP."
                 End Select
                 sSum = sSum1
             Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), tempSource)
@@ -55,8 +62,8 @@ Public Class CStops_WCIZLCross
             tExitInfo.bActive = True
 
             ' The CCI window starts 2 × nCCILength − 1 bars before entry, clamped to 0. For
-            ' example, entry 40, length 14 and exit bar 60 give start 13 and count 49.
-            oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILength) + 1), tExitInfo.nExitBar - lEntryRec + (2 * nCCILength) + 1, _
+            ' example, entry 40, length 14 and exit bar 60 give start 13 and count 48, up to bar 60.
+            oIndicators.indCCI(Math.Max(0, lEntryRec - (2 * nCCILength) + 1), tExitInfo.nExitBar - lEntryRec + (2 * nCCILength), _
                                 arrHigh, arrLow, arrClose, nCCILength, sCCI)
             Dim li_ExitOnHookCCI As Integer
 

@@ -8,6 +8,13 @@ Imports ZenveLor
 Public Class CSystemCCIZLC
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Selretia CCI Zero Line Cross", "WCIZLC", "Enters long when the CCI crosses up through the zero line and short when it crosses down through it.")
+        InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(0, "CCI Periods", enuParamType.enuParamTypePeriod, 14)
+        InitializeDisplaySettings(1, New String() {"CCI"})
+    End Sub
+
     'NAME: Central Line Zero
     'DESCRIPTION: Enters a long position when the CCI crossed up through the central line and enters a short position when the CCI crosses down through a central line.
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
@@ -111,15 +118,15 @@ Public Class CSystemCCIZLC
             ' Both tests are strict: a bar exactly at 0 breaks a crossing, so 5, 0, -3 gives no
             ' signal.
             If ((afIndicator(nRec - 1) > 0) And (afIndicator(nRec) < 0)) Then
-                oSignals.AddSignal(enuSignals.ssShort, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nRec)
                 If bPlot Then
                     ' Markers sit 20 above the CCI for shorts and 20 below it for longs.
-                    oSignals.AddSignalToPlot(enuSignals.ssShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             ElseIf ((afIndicator(nRec - 1) < 0) And (afIndicator(nRec) > 0)) Then
-                oSignals.AddSignal(enuSignals.ssLong, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nRec)
                 If bPlot Then
-                    oSignals.AddSignalToPlot(enuSignals.ssLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.enuChartZoneSystemPlot)
                 End If
             End If
         Next

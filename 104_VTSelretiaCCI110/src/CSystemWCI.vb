@@ -11,6 +11,13 @@ Imports ZenveLor
 ''' </summary>
 Public Class CciSystemHfe
 	Inherits CSystemBase
+
+	Public Sub New()
+		InitializeDescription("Selretia CCI Hook From Extreme", "WCIHFE", "Reversal system: sells when the CCI hooks down from above the extreme level by more than the hook size, buys when it hooks up from below the negative level.")
+		InitializeSystem(enuSystemClass.enuSystemClassOscillator)
+		InitializeParameters(3, New String() {"CCI Periods", "Extreme Level", "Hook Size"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 100, 20})
+		InitializeDisplaySettings(3, New String() {"CCI", "Long Hook", "Short Hook"})
+	End Sub
 	
 	Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 		'
@@ -146,11 +153,11 @@ Public Class CciSystemHfe
 			' last short signal.
 			If afCCI(n - 1) > fExtreme And ((afCCI(n - 1) - afCCI(n)) > fHookMagnitude) And afRisePrev Then
 				
-				Call oSignals.AddSignal(enuSignals.SellShort, n)
+				Call oSignals.AddSignal(enuSignals.enuSignalsShort, n)
 				If bPlot = True Then
 					
-					Call oSignals.AddSignalToPlot(enuSignals.SellShort, n, afCCI(n) + 20, enuPCDChartZone.ZONE_INDICATOR)
-					Call oPlot.PlotFullLine(n - 1, afCCI(n - 1) + 20, n, afCCI(n - 1), anColor(enuSignals.SellShort), enuLineStyle.LT_SOLID, 1, anPlotCol, anPlotRow)
+					Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, n, afCCI(n) + 20, enuPCDChartZone.enuChartZoneSystemPlot)
+					Call oPlot.PlotFullLine(n - 1, afCCI(n - 1) + 20, n, afCCI(n - 1), anColor(enuSignals.enuSignalsShort), enuLineStyle.enuLineStyleSolid, 1, anPlotCol, anPlotRow)
 					
 				End If
 				' Another short now needs at least one rising bar first.
@@ -158,11 +165,11 @@ Public Class CciSystemHfe
 				
 			ElseIf (afCCI(n - 1) < -fExtreme) And ((afCCI(n) - afCCI(n - 1)) > fHookMagnitude) And afFallPrev Then
 				
-				Call oSignals.AddSignal(enuSignals.BuyLong, n)
+				Call oSignals.AddSignal(enuSignals.enuSignalsLong, n)
 				If bPlot = True Then
 					
-					Call oPlot.PlotFullLine(n - 1, afCCI(n - 1) - 20, n, afCCI(n - 1), anColor(enuSignals.BuyLong), enuLineStyle.LT_SOLID, 1, anPlotCol, anPlotRow)
-					Call oSignals.AddSignalToPlot(enuSignals.BuyLong, n, afCCI(n) - 20, enuPCDChartZone.ZONE_INDICATOR)
+					Call oPlot.PlotFullLine(n - 1, afCCI(n - 1) - 20, n, afCCI(n - 1), anColor(enuSignals.enuSignalsLong), enuLineStyle.enuLineStyleSolid, 1, anPlotCol, anPlotRow)
+					Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, n, afCCI(n) - 20, enuPCDChartZone.enuChartZoneSystemPlot)
 					
 				End If
 				afFallPrev = False
@@ -231,6 +238,13 @@ End Class
 ''' </summary>
 Public Class CciSystemHtlb
 	Inherits CSystemBase
+
+	Public Sub New()
+		InitializeDescription("Selretia CCI Horizontal Trendline Break", "WCIHTLB", "Break system: tracks confirmed CCI pivots and signals when the CCI crosses a line through at least Bump Count nearly equal pivots.")
+		InitializeSystem(enuSystemClass.enuSystemClassPattern)
+		InitializeParameters(5, New String() {"CCI Periods", "Pivot Sense", "Cushion", "Inner Threshold", "Bump Count"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, New Single() {14, 30, 20, 100, 2})
+		InitializeDisplaySettings(3, New String() {"CCI", "Long Break", "Short Break"})
+	End Sub
 	
 	Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 		'
@@ -471,22 +485,22 @@ Public Class CciSystemHtlb
 				
 				' The long side stays disarmed until a downtrend makes a new CCI low.
 				afThumpedHighBump = False
-				Call oSignals.AddSignal(enuSignals.BuyLong, n)
+				Call oSignals.AddSignal(enuSignals.enuSignalsLong, n)
 				If bPlot = True Then
 					
-					Call oSignals.AddSignalToPlot(enuSignals.BuyLong, n, afCCI(n) - 20, enuPCDChartZone.ZONE_INDICATOR)
-					Call oPlot.PlotFullLine(anHighBumpBars(nBumpCountFound - 1), fInnerThumpThreshold, n, fInnerThumpThreshold, anColor(enuSignals.BuyLong), enuLineStyle.LT_SOLID, anWidth(enuSignals.BuyLong), anPlotCol, anPlotRow)
+					Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, n, afCCI(n) - 20, enuPCDChartZone.enuChartZoneSystemPlot)
+					Call oPlot.PlotFullLine(anHighBumpBars(nBumpCountFound - 1), fInnerThumpThreshold, n, fInnerThumpThreshold, anColor(enuSignals.enuSignalsLong), enuLineStyle.enuLineStyleSolid, anWidth(enuSignals.enuSignalsLong), anPlotCol, anPlotRow)
 					
 				End If
 				
 			ElseIf afFoundLowBump = True Then
 				
 				afThumpedLowBump = False
-				Call oSignals.AddSignal(enuSignals.SellShort, n)
+				Call oSignals.AddSignal(enuSignals.enuSignalsShort, n)
 				If bPlot = True Then
 					
-					Call oSignals.AddSignalToPlot(enuSignals.SellShort, n, afCCI(n) + 20, enuPCDChartZone.ZONE_INDICATOR)
-					Call oPlot.PlotFullLine(anLowBumpBars(nBumpCountFound - 1), fInnerThumpThreshold, n, fInnerThumpThreshold, anColor(enuSignals.SellShort), enuLineStyle.LT_SOLID, anWidth(enuSignals.BuyLong), anPlotCol, anPlotRow)
+					Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, n, afCCI(n) + 20, enuPCDChartZone.enuChartZoneSystemPlot)
+					Call oPlot.PlotFullLine(anLowBumpBars(nBumpCountFound - 1), fInnerThumpThreshold, n, fInnerThumpThreshold, anColor(enuSignals.enuSignalsShort), enuLineStyle.enuLineStyleSolid, anWidth(enuSignals.enuSignalsLong), anPlotCol, anPlotRow)
 					
 				End If
 				

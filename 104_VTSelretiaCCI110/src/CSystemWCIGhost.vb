@@ -9,6 +9,13 @@ Imports ZenveLor
 Public Class CSystemWCIGhost
     Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Selretia CCI Ghost", "WCIGHOST", "Tracks CCI pivots and signals when the CCI breaks the trendline through the last two highs (long) or lows (short) once the ghost pattern has formed.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(4, New String() {"CCI Periods", "Pivot Sense", "Exit Magnitude", "Inner Threshold"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, New Single() {14, 30, 20, 100})
+        InitializeDisplaySettings(3, New String() {"Ghost Trendline", "Long Ghost", "Short Ghost"})
+    End Sub
+
     'NAME: Selretia CCI Ghost with both CCI & WCI
     'DESCRIPTION: Code to look for potential buy / sell signal on ghost.  Ghost among this code is "bottom left hand peak" and "height right hand peak".
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
@@ -171,63 +178,63 @@ Public Class CSystemWCIGhost
             ' update runs after this block, so the rules see pivots as of the previous bar.
             If bBuyRule3 And nPivotVal = 1 Then
                 bEraseLongBuyMaxLine1 = False
-                oSignals.AddSignal(enuSignals.ssLong, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nRec)
                 If bPlot Then
-                    oSignals.AddSignalToPlot(enuSignals.ssLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.enuChartZoneSystemPlot)
                     ' Draws the pivot chain from the newest point back to H3 in anColor(1), then
                     ' the trendline from H2 to its height at nRec in anColor(0).
-                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nRec, afIndicator(nRec), anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nPivotRecL1, fShortBuyMinLine1, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH1, fLongBuyMaxLine1, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL2, fShortBuyMinLine2, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH2, fLongBuyMaxLine2, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL3, fShortBuyMinLine3, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nRec, fLongBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nRec, afIndicator(nRec), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nPivotRecL1, fShortBuyMinLine1, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH1, fLongBuyMaxLine1, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL2, fShortBuyMinLine2, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH2, fLongBuyMaxLine2, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL3, fShortBuyMinLine3, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nRec, fLongBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
                 End If
             ElseIf bBuyRule3 And nPivotVal = -1 Then
                 bEraseLongBuyMaxLine1 = False
-                oSignals.AddSignal(enuSignals.ssLong, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsLong, nRec)
                 If bPlot Then
-                    oSignals.AddSignalToPlot(enuSignals.ssLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, nRec, afIndicator(nRec) - 20, enuPCDChartZone.enuChartZoneSystemPlot)
                     ' While a low is tracked, the chain starts at the running low at nEndPlotRec
                     ' instead of the last recorded low.
-                    oPlot.PlotFullLine(nEndPlotRec, fCurrentPivot, nRec, afIndicator(nRec), anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nEndPlotRec, fCurrentPivot, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nPivotRecH1, fLongBuyMaxLine1, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL1, fShortBuyMinLine1, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH2, fLongBuyMaxLine2, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL2, fShortBuyMinLine2, anColor(1), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nRec, fLongBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nEndPlotRec, fCurrentPivot, nRec, afIndicator(nRec), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nEndPlotRec, fCurrentPivot, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nPivotRecH1, fLongBuyMaxLine1, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL1, fShortBuyMinLine1, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH2, fLongBuyMaxLine2, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL2, fShortBuyMinLine2, anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nRec, fLongBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
                 End If
             ElseIf bShortRule3 And nPivotVal = -1 Then
                 bEraseShortBuyMinLine1 = False
-                oSignals.AddSignal(enuSignals.ssShort, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nRec)
                 If bPlot Then
-                    oSignals.AddSignalToPlot(enuSignals.ssShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.enuChartZoneSystemPlot)
                     ' Short chains use anColor(2) and end with the trendline from L2 in
                     ' anColor(0).
-                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nRec, afIndicator(nRec), anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nPivotRecH1, fLongBuyMaxLine1, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL1, fShortBuyMinLine1, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH2, fLongBuyMaxLine2, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL2, fShortBuyMinLine2, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH3, fLongBuyMaxLine3, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nRec, fShortBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nRec, afIndicator(nRec), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nPivotRecH1, fLongBuyMaxLine1, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL1, fShortBuyMinLine1, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH2, fLongBuyMaxLine2, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH3, fLongBuyMaxLine3, nPivotRecL2, fShortBuyMinLine2, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH3, fLongBuyMaxLine3, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nRec, fShortBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
                 End If
             ElseIf bShortRule3 And nPivotVal = 1 Then
                 bEraseShortBuyMinLine1 = False
-                oSignals.AddSignal(enuSignals.ssShort, nRec)
+                oSignals.AddSignal(enuSignals.enuSignalsShort, nRec)
                 If bPlot Then
-                    oSignals.AddSignalToPlot(enuSignals.ssShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.pzLowerNSPlot)
+                    oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, nRec, afIndicator(nRec) + 20, enuPCDChartZone.enuChartZoneSystemPlot)
                     ' While a high is tracked, the short chain starts at the running high at
                     ' nEndPlotRec.
-                    oPlot.PlotFullLine(nEndPlotRec, fCurrentPivot, nRec, afIndicator(nRec), anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nEndPlotRec, fCurrentPivot, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nPivotRecL1, fShortBuyMinLine1, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH1, fLongBuyMaxLine1, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL2, fShortBuyMinLine2, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH2, fLongBuyMaxLine2, anColor(2), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
-                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nRec, fShortBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.lsSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nEndPlotRec, fCurrentPivot, nRec, afIndicator(nRec), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL1, fShortBuyMinLine1, nEndPlotRec, fCurrentPivot, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH1, fLongBuyMaxLine1, nPivotRecL1, fShortBuyMinLine1, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nPivotRecH1, fLongBuyMaxLine1, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecH2, fLongBuyMaxLine2, nPivotRecL2, fShortBuyMinLine2, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL3, fShortBuyMinLine3, nPivotRecH2, fLongBuyMaxLine2, anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
+                    oPlot.PlotFullLine(nPivotRecL2, fShortBuyMinLine2, nRec, fShortBuyCurrentLineHeightPoint, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1), afLowPlotData, afHighPlotData)
                 End If
             End If
 

@@ -24,9 +24,4 @@ Friend Module StrategyFolder
             Return oConn.ExecuteNonQuery(sSQL)
         End Using
     End Function
-
-    ''' <summary>No error was logged while the solver ran.</summary>
-    Friend Function ErrorFree() As Boolean
-        Return Not ZenveLor.modOTError.ErrorOccurred()
-    End Function
 End Module

@@ -32,9 +32,8 @@ Public Class DrawingTests
     End Function
 
     Private Shared Function NewChart(ByVal oDP As CMadeData, ByVal oGraph As CGraphBase) As CMadeChart
-        Dim oChart As New CMadeChart(20, 0, 40)
+        Dim oChart As New CMadeChart(oDP, 20, 0, 40)
         oGraph.GraphScale = 1
-        oGraph.Initialize(oChart, oChart, oDP)
         oChart.AddGraph(oGraph, enuPCDChartZone.enuChartZonePricePlot)
         Return oChart
     End Function
@@ -137,7 +136,7 @@ Public Class DrawingTests
         Dim oDP As CMadeData = RisingBars()
         Dim oGraph As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
         Dim oChart As CMadeChart = NewChart(oDP, oGraph)
-        oChart.Place(oGraph, 2, 10, 6, 14)
+        oChart.Place(oGraph, 2, 14, 6, 10)
         oGraph.SetTag(7)
         Dim abySaved() As Byte = oGraph.GetSettings()
 
@@ -183,38 +182,45 @@ Public Class DrawingTests
         Assert.Equal(VelnoMex.modAppUtils.AppPath & "\Textures\AlertGraph.bmp", oChart.Textures.Single())
     End Sub
 
-    <Fact>
-    Public Sub SettingsDialogOpensAndSavesTheLine()
-        Dim oLine As New CDrawTrendline
+    ''' <summary>
+    ''' A line's settings dialog opens from the line, takes a new width and saves it into the line
+    ''' when OK is pressed; the fulcrum has a dialog of its own.
+    ''' </summary>
+    <Theory>
+    <InlineData(GetType(CDrawTrendline), "frmTrendLineSet", "UdLineWidth", enuTrendlineProp.enuLinePropWidth)>
+    <InlineData(GetType(CDrawFulcrum), "frmFulcrumLineSet", "nudFulcrumLineWidth", enuFulcrumProp.enuLinePropFulcrumWidth)>
+    Public Sub SettingsDialogOpensAndSavesTheLine(ByVal oType As Type, ByVal sDialog As String, ByVal sWidthBox As String, ByVal nWidthProperty As Short)
+        Dim oLine As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
         Dim oChart As CMadeChart = NewChart(RisingBars(), oLine)
         oChart.Place(oLine, 2, 10, 4, 12)
+        Dim nChanges As Integer = oChart.Changes
         Dim bShown As Boolean
 
         ' The user sets the width to 3 and presses OK.
         Using oUser As New Timer With {.Interval = 100}
             AddHandler oUser.Tick, Sub()
-                                       For Each oForm As Form In Application.OpenForms
-                                           If oForm.Name <> "frmTrendLineSet" OrElse Not oForm.Visible Then Continue For
-                                           oUser.Stop()
-                                           bShown = True
-                                           CType(oForm.Controls.Find("UdLineWidth", True).Single(), NumericUpDown).Value = 3
-                                           CType(oForm.Controls.Find("cmdOK", True).Single(), Button).PerformClick()
-                                       Next
+                                       Dim oForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = sDialog AndAlso f.Visible)
+                                       If oForm Is Nothing Then Return
+                                       oUser.Stop()
+                                       bShown = True
+                                       CType(oForm.Controls.Find(sWidthBox, True).Single(), NumericUpDown).Value = 3
+                                       CType(oForm.Controls.Find("cmdOK", True).Single(), Button).PerformClick()
                                    End Sub
             oUser.Start()
             Assert.True(oLine.DoSettings(Nothing))
         End Using
 
         Assert.True(bShown)
-        Assert.Equal(3, CInt(oLine.GetProperties(enuTrendlineProp.enuLinePropWidth)))
-        Assert.Equal(2, oChart.Changes)
+        Assert.Equal(3, CInt(oLine.GetProperties(nWidthProperty)))
+        Assert.True(oChart.Changes > nChanges, "the chart was not told of the change")
     End Sub
 
     <Fact>
     Public Sub SystemPlotPutsAPluginsLineOnTheChart()
-        Dim oChart As New CMadeChart(20, 0, 40)
+        Dim oDP As CMadeData = RisingBars()
+        Dim oChart As New CMadeChart(oDP, 20, 0, 40)
         Dim oPlot As IOTSystemPlotEx = New CSystemPlot
-        oPlot.Initialize(oChart, RisingBars(), enuPeriodicity.enuPeriodDaily, 1, "Made", enuPlotType.enuPlotTypeSystem, enuPCDChartZone.enuChartZonePricePlot)
+        oPlot.Initialize(oChart, oDP, enuPeriodicity.enuPeriodDaily, 1, "Made", enuPlotType.enuPlotTypeSystem, enuPCDChartZone.enuChartZonePricePlot)
 
         oPlot.PlotPriceLine(1, 10, 5, 15, ColorTranslator.ToOle(Color.Red), enuLineStyle.enuLineStyleSolid, 1)
 

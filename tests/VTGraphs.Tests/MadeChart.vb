@@ -21,13 +21,15 @@ Public Class CMadeChart
     Public ReadOnly Graphs As New List(Of IOTGraph)
     Public ReadOnly Textures As New List(Of String)
     Public Changes As Integer
+    Private ReadOnly moDP As COTDPBase
     Private ReadOnly moGraphics As Graphics
     Private ReadOnly mfBars, mfMin, mfMax As Single
     Private ReadOnly maScales As New Dictionary(Of Integer, RectangleF)
     Private ReadOnly maoTextures As New List(Of Bitmap)
     Private ReadOnly moDefaults As New Dictionary(Of enuGraphType, Object)
 
-    Public Sub New(ByVal fBars As Single, ByVal fMinPrice As Single, ByVal fMaxPrice As Single)
+    Public Sub New(ByVal oDP As COTDPBase, ByVal fBars As Single, ByVal fMinPrice As Single, ByVal fMaxPrice As Single)
+        moDP = oDP
         Picture = New Bitmap(400, 300)
         moGraphics = Graphics.FromImage(Picture)
         moGraphics.Clear(Color.White)
@@ -380,7 +382,9 @@ Public Class CMadeChart
         End Get
     End Property
 
+    ''' <summary>The chart binds a graph it takes to itself and to its bars.</summary>
     Public Sub AddGraph(ByVal oGraph As IOTGraph, ByVal nChartZone As enuPCDChartZone) Implements IOTGraphManager.AddGraph
+        oGraph.Initialize(Me, Me, moDP)
         Graphs.Add(oGraph)
     End Sub
 

@@ -84,7 +84,7 @@ Public Class CMadeData
     End Property
     Public Overrides ReadOnly Property Period() As IPeriod
         Get
-            Throw New NotSupportedException()
+            Return New VelnoMex.CPeriod(enuPeriodicity.enuPeriodDaily, 1)
         End Get
     End Property
     Public Overrides ReadOnly Property Volume(ByVal nRec As Integer) As Single

@@ -177,21 +177,33 @@ Friend Module ProgramFolder
     End Function
 
     ''' <summary>
-    ''' Runs the action on the first shown window of that name (the report windows are modal, so
-    ''' the test's own call returns when the action closes it).
+    ''' Shows a report (oShow returns when its modal window closes): once the report window is up,
+    ''' oRead reads it and the window is closed; what oRead threw is thrown here.
     ''' </summary>
-    Friend Sub WhenShown(ByVal sName As String, ByVal oAction As Action(Of System.Windows.Forms.Form))
+    Friend Sub ShowAndRead(ByVal oShow As Action, ByVal oRead As Action(Of System.Windows.Forms.Form))
+        Dim exRead As Exception = Nothing
         Dim oTimer As New System.Windows.Forms.Timer() With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
                                     For Each oForm As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms
-                                        If oForm.Visible AndAlso oForm.Name = sName Then
+                                        If oForm.Visible AndAlso oForm.Name = "frmReport" Then
                                             oTimer.Stop()
-                                            oForm.BeginInvoke(New Action(Sub() oAction(oForm)))
+                                            oForm.BeginInvoke(New Action(Sub()
+                                                                             Try
+                                                                                 oRead(oForm)
+                                                                             Catch ex As Exception
+                                                                                 exRead = ex
+                                                                             Finally
+                                                                                 oForm.Close()
+                                                                             End Try
+                                                                         End Sub))
                                             Exit For
                                         End If
                                     Next
                                 End Sub
         oTimer.Start()
+        oShow()
+        oTimer.Stop()
+        If exRead IsNot Nothing Then Throw New Exception("Reading the report window failed.", exRead)
     End Sub
 
     ''' <summary>The profile's database, whose focus list holds the symbols whose orders the reports read.</summary>

@@ -43,12 +43,11 @@ Public Class ReportTests
 
         Dim colShown As Dictionary(Of String, List(Of String())) = Nothing
         Dim sTitle As String = Nothing
-        ProgramFolder.WhenShown("frmReport", Sub(f)
-                                                 colShown = Shown(f)
-                                                 sTitle = f.Text
-                                                 f.Close()
-                                             End Sub)
-        oEquity.GenerateTradeReport(oEquity.CombineTrades("Fixed Dollar Amount"), "Fixed Dollar Amount", False, False, oParameters)
+        ProgramFolder.ShowAndRead(Sub() oEquity.GenerateTradeReport(oEquity.CombineTrades("Fixed Dollar Amount"), "Fixed Dollar Amount", False, False, oParameters),
+                                  Sub(f)
+                                      colShown = Shown(f)
+                                      sTitle = f.Text
+                                  End Sub)
 
         Assert.Equal("", ProgramFolder.ErrorLog())
         Assert.Equal("Viewing Equity Trades Report", sTitle)
@@ -78,12 +77,11 @@ Public Class ReportTests
 
         Dim colShown As Dictionary(Of String, List(Of String())) = Nothing
         Dim sHeader As String = Nothing
-        ProgramFolder.WhenShown("frmReport", Sub(f)
-                                                 colShown = Shown(f)
-                                                 sHeader = f.Controls.Find("crvReport", True)(0).Controls.OfType(Of TextBox)().Single().Text
-                                                 f.Close()
-                                             End Sub)
-        oEquity.GenerateStatsReport(aoStats, False, False, CMadeMarket.Parameters())
+        ProgramFolder.ShowAndRead(Sub() oEquity.GenerateStatsReport(aoStats, False, False, CMadeMarket.Parameters()),
+                                  Sub(f)
+                                      colShown = Shown(f)
+                                      sHeader = f.Controls.Find("crvReport", True)(0).Controls.OfType(Of TextBox)().Single().Text
+                                  End Sub)
 
         Assert.Equal("", ProgramFolder.ErrorLog())
         Dim asEnding() As String = colShown("Equity_Statistics").Single(Function(r) r(1) = "Ending_Equity")
@@ -109,18 +107,17 @@ Public Class ReportTests
         Dim oEquity As CEquity = oMarket.Run(oParameters, aoCalc, aoStats, "Fixed Trade Size", 10)
 
         Dim aasGains As New List(Of String())
-        ProgramFolder.WhenShown("frmReport", Sub(f)
-                                                 Dim lstFields As ComboBox = DirectCast(f.Controls.Find("lstSortFields", True)(0), ComboBox)
-                                                 Dim lstDirection As ComboBox = DirectCast(f.Controls.Find("lstDirection", True)(0), ComboBox)
-                                                 aasGains.Add(Gains(f))
-                                                 lstDirection.SelectedIndex = 1
-                                                 lstFields.SelectedIndex = lstFields.Items.IndexOf("G\L($)")
-                                                 aasGains.Add(Gains(f))
-                                                 lstDirection.SelectedIndex = 0
-                                                 aasGains.Add(Gains(f))
-                                                 f.Close()
-                                             End Sub)
-        oEquity.GenerateTradeReport(oEquity.CombineTrades("Fixed Trade Size"), "Fixed Trade Size", False, False, oParameters)
+        ProgramFolder.ShowAndRead(Sub() oEquity.GenerateTradeReport(oEquity.CombineTrades("Fixed Trade Size"), "Fixed Trade Size", False, False, oParameters),
+                                  Sub(f)
+                                      Dim lstFields As ComboBox = DirectCast(f.Controls.Find("lstSortFields", True)(0), ComboBox)
+                                      Dim lstDirection As ComboBox = DirectCast(f.Controls.Find("lstDirection", True)(0), ComboBox)
+                                      aasGains.Add(Gains(f))
+                                      lstDirection.SelectedIndex = 1
+                                      lstFields.SelectedIndex = lstFields.Items.IndexOf("G\L($)")
+                                      aasGains.Add(Gains(f))
+                                      lstDirection.SelectedIndex = 0
+                                      aasGains.Add(Gains(f))
+                                  End Sub)
 
         Assert.Equal("", ProgramFolder.ErrorLog())
         Assert.Equal({"20", "-10", "30"}, aasGains(0))
@@ -154,12 +151,11 @@ Public Class ReportTests
 
         Dim colShown As Dictionary(Of String, List(Of String())) = Nothing
         Dim sHeader As String = Nothing
-        ProgramFolder.WhenShown("frmReport", Sub(f)
-                                                 colShown = Shown(f)
-                                                 sHeader = f.Controls.Find("crvReport", True)(0).Controls.OfType(Of TextBox)().Single().Text
-                                                 f.Close()
-                                             End Sub)
-        oReporting.GenerateAccountSummary(oData, False)
+        ProgramFolder.ShowAndRead(Sub() oReporting.GenerateAccountSummary(oData, False),
+                                  Sub(f)
+                                      colShown = Shown(f)
+                                      sHeader = f.Controls.Find("crvReport", True)(0).Controls.OfType(Of TextBox)().Single().Text
+                                  End Sub)
         oReporting.Dispose()
 
         Assert.Equal("", ProgramFolder.ErrorLog())
@@ -181,11 +177,10 @@ Public Class ReportTests
         Assert.True(oSummary.Initialize("Stocks", {"Made"}, "Made", enuPeriodicity.enuPeriodDaily, 1, New TypeAnalyzeSettings))
 
         Dim colShown As Dictionary(Of String, List(Of String())) = Nothing
-        ProgramFolder.WhenShown("frmReport", Sub(f)
-                                                 colShown = Shown(f)
-                                                 f.Close()
-                                             End Sub)
-        oSummary.GenerateReport(False, enuReportTypes.enuStrategyPerformanceSummary)
+        ProgramFolder.ShowAndRead(Sub() oSummary.GenerateReport(False, enuReportTypes.enuStrategyPerformanceSummary),
+                                  Sub(f)
+                                      colShown = Shown(f)
+                                  End Sub)
 
         Assert.Equal("", ProgramFolder.ErrorLog())
         ' Item, then the back test's trades, profitable trades and hit rate.

@@ -184,10 +184,9 @@ namespace TELDAREL.AnalyticsServer
                 {
                     switch (enError)
                     {
-                        case enuNSError.nsBadUserName:
-                        case enuNSError.nsBadPassword:
-                        case enuNSError.nsLoginFailed:
-                        case enuNSError.nsEntitlementViolation:
+                        case enuNSError.enuInvalidUserPassword:
+                        case enuNSError.enuAccessDenied:
+                        case enuNSError.enuNotEntitled:
                             return true;
                     }
                 }
@@ -690,7 +689,9 @@ namespace TELDAREL.AnalyticsServer
                     // this API.
                     oContext = new InstanceContext(this);
                     String sBinding = String.Format(@"net.tcp://{0}/Analytics/tcp", server);
-                    moProxy = new AnalyticsServerChannel(oContext, "AnalyticsServerTcp", sBinding);
+                    // No endpoint configuration ships, so the binding is given here. Mono's duplex
+                    // client never completes a Close; CloseProxy aborts it after CloseTimeout.
+                    moProxy = new AnalyticsServerChannel(oContext, new NetTcpBinding(SecurityMode.None) { CloseTimeout = TimeSpan.FromSeconds(2) }, new EndpointAddress(sBinding));
 
                     modOTError.Log("Connect to {0} succeeded.", server);
                     m_connectedServer = server;

@@ -6,7 +6,6 @@ using System.CodeDom.Compiler;
 using TELDAREL;
 using TELDAREL.AnalyticsServer;
 using ZenveLor;
-using VTGateway110;
 using System.Collections.Generic;
 using System.Runtime.Serialization.Json;
 
