@@ -21,5 +21,7 @@ Public Enum enuPeriodicity
    enuPeriodMonthly = 4
    enuPeriodQuarterly = 5
    enuPeriodYearly = 6
+   enuPeriodHours = 7 'hour and second bars, which 071's measurement scales name apart; the data layer keeps hours as
+   enuPeriodSeconds = 8 'minute bars and has no second bars, so no series reports these two
    enuPeriodAll = &HFF
 End Enum

@@ -1018,7 +1018,7 @@ Public Class CDrawRegressionChannel
         fRegDenominator = CType(IIf(nNumRecs <> 0, nXSq - (nSumX * nSumX) / nNumRecs, 0), Single)
 
         fRegSlope = TIIf(fRegDenominator <> 0, fRegNumerator / fRegDenominator, 0)
-        fRegIntercept = CType(IIf(fRegSlope <> 0, (nSumY - (fRegSlope * nSumX)) / nNumRecs, 0), Single)
+        fRegIntercept = CType(IIf(nNumRecs <> 0, (nSumY - (fRegSlope * nSumX)) / nNumRecs, 0), Single)
 
 
         ' Worked example with closes 10, 12 and 14 at x = 1, 2, 3: sums are x 6, y 36, x² 14 and

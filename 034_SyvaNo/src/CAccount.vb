@@ -499,7 +499,7 @@ Public Class CAccount
     ''' index outside 0 to NumTransactions - 1 throws, and the exception goes to the catch filter
     ''' below.
     ''' </summary>
-    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As IAccount.enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String)
+    Public Sub EditTransaction(ByVal nTransactionNumber As Integer, ByVal dTransDate As Date, ByVal nTransType As IAccount.enuTransactionType, ByVal dAmount As Double, ByVal sMemo As String) Implements IAccount.EditTransaction
         Dim sWinErr As String = String.Empty
 
         Try
@@ -515,10 +515,9 @@ Public Class CAccount
     End Sub
 
     ''' <summary>
-    ''' The index is zero-based, as in Transaction(nIndex). This method is Public but not part of
-    ''' IAccount, so callers need a CAccount reference; the same holds for EditTransaction.
+    ''' The index is zero-based, as in Transaction(nIndex).
     ''' </summary>
-    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer)
+    Public Sub DeleteTransaction(ByVal nTransactionNumber As Integer) Implements IAccount.DeleteTransaction
         Dim lPntr As Integer
 
         Dim sWinErr As String = String.Empty
@@ -1045,7 +1044,7 @@ Public Class CAccount
         End Get
     End Property
 
-    Private ReadOnly Property Transaction(ByVal nIndex As Integer) As IAccount.TypeAccountTransaction Implements IAccount.Item
+    Private ReadOnly Property Transaction(ByVal nIndex As Integer) As IAccount.TypeAccountTransaction Implements IAccount.Transaction
         Get
             Return matTransactions(nIndex)
         End Get

@@ -132,7 +132,7 @@ Public Class CAccountCollection
 
 	End Function
 
-	Private Property IAccountCollection_Item(ByVal sAccountName As String) As IAccount Implements IAccountCollection.Item
+	Private Property IAccountCollection_Item(ByVal sAccountName As String) As IAccount Implements IAccountCollection.Account
 		Get
 			moAccountsLock.EnterReadLock()
 			Try

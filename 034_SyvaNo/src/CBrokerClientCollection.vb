@@ -77,7 +77,7 @@ Public Class CBrokerClientCollection
 	''' Get returns Nothing for an unknown name. Set only replaces a client that already exists; an
 	''' unknown name is ignored, so new clients must go through AddClient.
 	''' </summary>
-	Private Property Client(ByVal sBrokerName As String) As ZenveLor.IBrokerClient Implements ZenveLor.IBrokerClientCollection.Item
+	Private Property Client(ByVal sBrokerName As String) As ZenveLor.IBrokerClient Implements ZenveLor.IBrokerClientCollection.Client
 		Get
 			If ContainsClient(sBrokerName) Then
 				Return CType(Dictionary.Item(sBrokerName), ZenveLor.IBrokerClient)

@@ -19,7 +19,7 @@ Public Class COrderCollection
 #Region "IOrderCollection Implementation"
 
 #Region "Public Indexer (C#) - Not available to VB/VBA Clients"
-    Public Property Item(ByVal sOrderNumber As String) As ZenveLor.IOrder Implements ZenveLor.IOrderCollection.Item
+    Public Property Item(ByVal sOrderNumber As String) As ZenveLor.IOrder Implements ZenveLor.IOrderCollection.Order
         Get
             ' An unknown order number gives Nothing rather than an exception.
             moOrdersLock.EnterReadLock()

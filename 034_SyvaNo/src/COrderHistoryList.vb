@@ -137,7 +137,7 @@ Public Class COrderHistoryList : Inherits MarshalByRefObject : Implements IOrder
         End Get
     End Property
 
-    Private Property OrderAtIndex(ByVal nIndex As Integer) As IOrder Implements IOrderHistoryList.Item
+    Private Property OrderAtIndex(ByVal nIndex As Integer) As IOrder Implements IOrderHistoryList.Order
         Get
             moOrdersLock.EnterReadLock()
             Try

@@ -87,7 +87,7 @@ Public Class COrderNotificationCollection
                           ByVal sCountry As String,
                           ByVal sExchange As String,
                              ByVal nSymbolType As ZenveLor.enuSymbolType,
-                          ByVal dDate As Date) As ZenveLor.IOrderNotification Implements ZenveLor.IOrderNotificationCollection.Item
+                          ByVal dDate As Date) As ZenveLor.IOrderNotification Implements ZenveLor.IOrderNotificationCollection.Notification
         Get
             Dim sKey As String = Key(sAccountName, sSymbol, sCountry, sExchange, nSymbolType, dDate)
             If Dictionary.Contains(sKey) Then

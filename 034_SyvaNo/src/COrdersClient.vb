@@ -3,7 +3,6 @@ Imports ZenveLor.CJournalEntries
 Imports ZenveLor.modOTError
 Imports ZenveLor.modConstants
 Imports ZenveLor.enuOrderGlyph
-Imports ZenveLor.IOrder
 Imports VTWeb110.CWebComm
 Imports VTWeb110.CBrokerAccountsClient
 Imports ZenveLor.CSymbols
@@ -257,7 +256,7 @@ Public Class COTWeb
   Public Sub SavePositionTransaction(
     nCustNum As Integer, sBroker As String, sAccountName As String, sSymbol As String, sCountry As String,
     sExchange As String, nSymbolType As enuSymbolType, dEntryDate As Date, dTransDate As Date,
-    nOrderAction As enuOrderAction, nOrderType As enuOrderType, fQuantity As Single, dPrice As Double,
+    nOrderAction As IOrder.enuOrderAction, nOrderType As IOrder.enuOrderType, fQuantity As Single, dPrice As Double,
     dCommission As Double, dTotalAmount As Double
   )
     Const sPROC As String = "SavePositionTransaction"

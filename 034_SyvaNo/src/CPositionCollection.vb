@@ -220,7 +220,7 @@ Public Class CPositionCollection
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As IPositionManager Implements IPositionCollection.Item
+	Private Property Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As IPositionManager Implements IPositionCollection.Position
 		Get
 			Dim sKey As String
 			sKey = Key(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
@@ -252,7 +252,7 @@ Public Class CPositionCollection
 		End Set
 	End Property
 
-    Private Property Item(ByVal sID As String) As IPositionManager Implements IPositionCollection.Item
+    Private Property Item(ByVal sID As String) As IPositionManager Implements IPositionCollection.Position
         Get
             Dim oReturnList As IEnumerable(Of IPositionManager)
 
@@ -376,7 +376,7 @@ Public Class CPositionCollection
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Private ReadOnly Property SubPositions(ByVal sAccountName As String) As List(Of IPosition) Implements IPositionCollection.SubPositions
+	Private ReadOnly Property SubPositions(ByVal sAccountName As String) As List(Of IPosition) Implements IPositionCollection.SubPositionsByAccount
 		Get
 			Dim oGroupList As List(Of IPositionManager)
 			Dim oReturnList As New List(Of IPosition)
@@ -402,7 +402,7 @@ Public Class CPositionCollection
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Private ReadOnly Property SubPositionsVB6(ByVal sAccountName As String) As IPosition() Implements IPositionCollection.SubPositionsVB6
+	Private ReadOnly Property SubPositionsVB6(ByVal sAccountName As String) As IPosition() Implements IPositionCollection.SubPositionsByAccountVB6
 		Get
 			' Bound -1 gives a zero-length array when the account has no sub-positions.
 			Dim asReturn(-1) As IPosition
@@ -438,7 +438,7 @@ Public Class CPositionCollection
 	''' <value></value>
 	''' <returns></returns>
 	''' <remarks></remarks>
-	Private ReadOnly Property NumPositions(ByVal sAccountName As String) As Integer Implements IPositionCollection.NumPositions
+	Private ReadOnly Property NumPositions(ByVal sAccountName As String) As Integer Implements IPositionCollection.NumPositionsByAccount
 		Get
 			Dim oPositionColl As List(Of IPositionManager)
 			oPositionColl = Me.PositionsByAccount(sAccountName)

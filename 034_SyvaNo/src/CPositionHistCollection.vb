@@ -144,7 +144,7 @@ Public Class CPositionHistCollection
     ''' Reading an unknown ID gives Nothing. Setting an unknown ID does nothing, so this setter
     ''' never adds.
     ''' </summary>
-    Private Property IPositionHistCollection_Item(ByVal sID As String) As IPositionManager Implements IPositionHistCollection.Item
+    Private Property IPositionHistCollection_Item(ByVal sID As String) As IPositionManager Implements IPositionHistCollection.Position
         Get
 
             moPositionsLock.EnterReadLock()
@@ -229,7 +229,7 @@ Public Class CPositionHistCollection
         End Get
     End Property
 
-    Private ReadOnly Property posn_Item(ByVal sAccountName As String) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.Item
+    Private ReadOnly Property posn_Item(ByVal sAccountName As String) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.SubPositionsByAccount
         Get
             Dim allSubPositions As List(Of IPosition) = New List(Of IPosition)
 
@@ -248,7 +248,7 @@ Public Class CPositionHistCollection
         End Get
     End Property
 
-    Private ReadOnly Property posnVB6_Item(ByVal sAccountName As String) As IPosition() Implements IPositionHistCollection.Item
+    Private ReadOnly Property posnVB6_Item(ByVal sAccountName As String) As IPosition() Implements IPositionHistCollection.SubPositionsByAccountVB6
         Get
             Dim positions() As IPosition = {}
             Dim subPositions As List(Of IPosition) = Me.posn_Item(sAccountName)
@@ -263,7 +263,7 @@ Public Class CPositionHistCollection
     End Property
 
 
-    Private ReadOnly Property mstch_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.Item
+    Private ReadOnly Property mstch_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.SubPositionsByUnderlyer
         Get
             Dim allSubPositions As List(Of IPosition) = New List(Of IPosition)
 
@@ -288,7 +288,7 @@ Public Class CPositionHistCollection
         End Get
     End Property
 
-    Private ReadOnly Property mstt_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dStartDate As Date) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.Item
+    Private ReadOnly Property mstt_Item(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dStartDate As Date) As System.Collections.Generic.List(Of IPosition) Implements IPositionHistCollection.SubPositionsByUnderlyer
         Get
             Dim allSubPositions As List(Of IPosition) = New List(Of IPosition)
 
@@ -330,7 +330,7 @@ Public Class CPositionHistCollection
     ''' <summary>
     ''' Counts position managers for the account, not their sub-positions.
     ''' </summary>
-    Private ReadOnly Property NumPositionsByAccount(ByVal sAccountName As String) As Integer Implements IPositionHistCollection.Item
+    Private ReadOnly Property NumPositionsByAccount(ByVal sAccountName As String) As Integer Implements IPositionHistCollection.NumPositionsByAccount
         Get
             Dim positionManagersForAccount As List(Of IPositionManager) = Me.PositionsByAccount(sAccountName)
             Return positionManagersForAccount.Count

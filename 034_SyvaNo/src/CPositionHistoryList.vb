@@ -117,7 +117,7 @@ Public Class CPositionHistoryList
         Return ahistPosition
     End Function
 
-    Private Property IPositionHistoryList_Item(ByVal nIndex As Integer) As IPosition Implements IPositionHistoryList.Item
+    Private Property IPositionHistoryList_Item(ByVal nIndex As Integer) As IPosition Implements IPositionHistoryList.Position
         Get
 
             If ValidIndex(nIndex) Then

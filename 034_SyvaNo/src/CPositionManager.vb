@@ -453,7 +453,7 @@ Public Class CPositionManager
 		End Get
 	End Property
 
-	Private ReadOnly Property IPositionManager_Positions(ByVal nSymbolType As enuSymbolType) As Integer Implements IPositionManager.Positions
+	Private ReadOnly Property IPositionManager_Positions(ByVal nSymbolType As enuSymbolType) As Integer Implements IPositionManager.NumPositionsByType
 		Get
 			Dim oPosition As IPosition
 

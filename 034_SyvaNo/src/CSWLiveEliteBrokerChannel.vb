@@ -1,4 +1,3 @@
-Imports SWLiveBase.ISWLiveEliteBroker
 Imports System.ServiceModel
 
 ''' <summary>

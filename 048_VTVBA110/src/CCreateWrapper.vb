@@ -168,9 +168,9 @@ Partial Public Class CCreateWrapper
             Select Case nType
                 ' Numeric, boolean and double-series parameters all become Single in the
                 ' script signature; unlisted types give an empty string.
-                Case enuParamType.ptINT, enuParamType.ptDOUBLE, enuParamType.ptBOOL, enuParamType.ptDOUBLESERIES
+                Case enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypePeriod
                     GetParamType = "Single"
-                Case enuParamType.ptSTRING, enuParamType.ptCHARSERIES
+                Case enuParamType.enuParamTypeString, enuParamType.enuParamTypeEnum
                     GetParamType = "String"
                 Case Else
                     GetParamType = ""
@@ -219,9 +219,9 @@ Partial Public Class CCreateWrapper
         ' split in GetParamType.
         For nCount = 0 To nNumParams - 1
             If uInfo(nCount).nType = _
-                    enuParamType.ptSTRING OrElse _
+                    enuParamType.enuParamTypeString OrElse _
                     uInfo(nCount).nType = _
-                    enuParamType.ptCHARSERIES Then
+                    enuParamType.enuParamTypeEnum Then
                 sCode = sCode & sName & "(" & nCount & ").sValue = " & CIDE.ScriptNameFix(moIndicator.ParameterName(nCount)) & vbNewLine
             Else
                 sCode = sCode & sName & "(" & nCount & ").nValue = " & CIDE.ScriptNameFix(moIndicator.ParameterName(nCount)) & vbNewLine

@@ -828,7 +828,7 @@ Public Class CFormulaBuildingBlocksMgr
                 If i > 0 Then sDefaultParamStr += ","
 
                 'write the default value
-                If oPlottable.ParameterType(i) = enuParamType.eStringConst Then
+                If oPlottable.ParameterType(i) = enuParamType.enuParamTypeString Then
                     'include quotes
                     sDefaultParamStr += """" & oPlottable.ParameterFixedValueString(i) & """"
                 Else

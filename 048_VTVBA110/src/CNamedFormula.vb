@@ -77,7 +77,7 @@ Try_Again:
 Try_Again:
         Try
 
-            Dim sText As String = CIDE.GetScriptDirective(enumVBAScriptType.enumVBAFormula)
+            Dim sText As String = CIDE.GetScriptDirective(enumVBAScriptType.enuNamedFormulas)
             sText &= vbCrLf
             sText &= "'#Description: " & Me.Description
             sText &= vbCrLf

@@ -207,7 +207,7 @@ Public Class CNamedFormulaMgr
         Dim sFile As String
         Dim sInvalidFiles As String
 
-        asFiles = CIDE.GetScriptFiles(enumVBAScriptType.vbModNamedFormula)
+        asFiles = CIDE.GetScriptFiles(enumVBAScriptType.enuNamedFormulas)
         ' With no script files, nothing is loaded, and Initialize still marks the manager as
         ' initialized.
         If asFiles Is Nothing Then Exit Sub
@@ -453,7 +453,7 @@ Public Class CNamedFormulaMgr
             fs.Close()
 
             'Compile based on the above change to updates dll
-            goIDE.Compile(enuVBACompileProject.vbParsing, "", False, False, False, True, Nothing, "")
+            goIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Nothing, "")
         Catch
             Return False
         End Try
@@ -534,7 +534,7 @@ Public Class CNamedFormulaMgr
             Dim nInstance As Integer = 1
             Dim sNewName As String
 
-            Dim sFilePath As String = "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.vbModNamedFormula, "") & "\{0}.txt"
+            Dim sFilePath As String = "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuNamedFormulas, "") & "\{0}.txt"
 
             ' Numbering starts at 2. For "Rsi" the first try is "Rsi2", then "Rsi3" and so on,
             ' until the name is neither in the collection nor present as a file.
@@ -555,7 +555,7 @@ Public Class CNamedFormulaMgr
         Dim sPath As String
 
         'If the module folder does not exists, then create one first
-        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.vbModNamedFormula, "")
+        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuNamedFormulas, "")
         If Not DirectoryExists(sPath) Then IO.Directory.CreateDirectory(sPath)
 
         'Construct full path
@@ -736,7 +736,7 @@ Public Class CNamedFormulaMgr
             'Remove the NamedFormula file from the System
             If oNamedFormula.IsTechnical AndAlso FileExists(oNamedFormula.FilePath) Then
                 System.IO.File.Delete(oNamedFormula.FilePath)
-                goIDE.Compile(enuVBACompileProject.vbParsing, "", False, False, False, True, Nothing, "")
+                goIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Nothing, "")
             End If
 
             ' Remove does nothing if the key is absent.
@@ -781,7 +781,7 @@ Public Class CNamedFormulaMgr
                     ' File.Move throws if the target exists or the source is missing. This
                     ' returns False before the in-memory name or the collection changes.
                     System.IO.File.Move(oNamedFormula.FilePath, sNewFilePath)
-                    goIDE.Compile(enuVBACompileProject.vbParsing, "", False, False, False, True, Nothing, "")
+                    goIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Nothing, "")
                 Catch
                     Return False
                 End Try
@@ -878,7 +878,7 @@ Public Class CNamedFormulaMgr
             goMouse.Busy()
 
             'Compile...
-            goIDE.Compile(enuVBACompileProject.vbParsing, "", False, False, False, False, Nothing, sErrorString)
+            goIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, False, Nothing, sErrorString)
 
             'Errors in Parser
             sErrorMsgs = CIDE.GetFailedFileVBAErrorMsg(sErrorString)

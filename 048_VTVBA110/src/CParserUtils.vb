@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports NetEdit = VTEditor110.Editor
+Imports NetEdit = Editor
 Imports ZenveLor
 
 ''' <summary>
@@ -816,10 +816,10 @@ nomatch:
    ''////// True for scripts that must return a value
    Friend Shared Function NeedReturnStmt(ByVal nScriptType As enumVBAScriptType) As Boolean
       Select Case nScriptType
-         Case enumVBAScriptType.enumIndicator, enumVBAScriptType.enumStrategy, enumVBAScriptType.enumAlert, enumVBAScriptType.enumStyleClass, enumVBAScriptType.enumNamedFormula, enumVBAScriptType.enumScan, enumVBAScriptType.enumScanClass, enumVBAScriptType.enumWatchList, enumVBAScriptType.enumWatchListClass
+         Case enumVBAScriptType.enuIndicator, enumVBAScriptType.enuFloatFunc, enumVBAScriptType.enuAlertFunc, enumVBAScriptType.enuColorChartsFunc, enumVBAScriptType.enuNamedFormulas, enumVBAScriptType.enuTechFormula, enumVBAScriptType.enuDSSMarketFilterFunc, enumVBAScriptType.enuTechFormula, enumVBAScriptType.enuDSSSignalRankFunc
             Return True
 
-         Case enumVBAScriptType.enumExpert, enumVBAScriptType.enumStop
+         Case enumVBAScriptType.enuSystem, enumVBAScriptType.enuStop
 
             Return False
          Case Else
@@ -852,11 +852,11 @@ nomatch:
 
          If soParsed.Length > 0 AndAlso soParsed.ToLower.StartsWith("plot") Then
 
-            Dim soName As String = GetPlotLineName(soParsed, soFnName, (nScriptType = enumVBAScriptType.enumStop))
+            Dim soName As String = GetPlotLineName(soParsed, soFnName, (nScriptType = enumVBAScriptType.enuStop))
 
             ' In a stop script, plot, plothist and plottrendline keep the function name but
             ' give no line name.
-            If soName Is Nothing AndAlso soFnName IsNot Nothing AndAlso nScriptType = enumVBAScriptType.enumStop Then
+            If soName Is Nothing AndAlso soFnName IsNot Nothing AndAlso nScriptType = enumVBAScriptType.enuStop Then
                sErrorLine = soFnName
                nErrorFlag = enumErrorFlag.InvalidInStop
                Return Nothing
@@ -3449,7 +3449,7 @@ xxxee:
 
       Select Case CIDE.DetermineScriptTypeFromFunctionName(sFnName, System.IO.Path.GetDirectoryName(sPath))
 
-         Case enumVBAScriptType.enumNamedFormula
+         Case enumVBAScriptType.enuNamedFormulas
             Return True
          Case Else
             Return False

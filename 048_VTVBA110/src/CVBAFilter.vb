@@ -40,7 +40,7 @@ Public NotInheritable Class CVBAFilter
 #End Region
 
 #Region "Init"
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
         Const sProcName As String = "SetNumParameters"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -56,7 +56,7 @@ Public NotInheritable Class CVBAFilter
         End Try
     End Sub
 
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
         Const sProcName As String = "InitLineNames"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -85,7 +85,7 @@ Public NotInheritable Class CVBAFilter
         End Try
     End Sub
 
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
         Const sProcName As String = "Description"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -99,7 +99,7 @@ Public NotInheritable Class CVBAFilter
         End Try
     End Sub
 
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
         Const sProcName As String = "ShortName"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -117,7 +117,7 @@ Public NotInheritable Class CVBAFilter
     ''' The Double overloads narrow every value to Single and forward to the interface
     ''' implementations, so precision beyond Single is lost.
     ''' </summary>
-    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
         Const sProcName As String = "Param"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -136,7 +136,7 @@ Public NotInheritable Class CVBAFilter
 
         Try
 
-            InitializeParameters(nParamID, sName, enuParamType.enuFloat, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
 
             Exit Sub
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
@@ -153,7 +153,7 @@ Public NotInheritable Class CVBAFilter
 
         Try
 
-            InitializeParameters(nParamID, sName, enuParamType.enuInteger, CSng(nFixed))
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
 
             Exit Sub
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
@@ -161,7 +161,7 @@ Public NotInheritable Class CVBAFilter
         End Try
     End Sub
 
-    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
         Const sProcName As String = "Param"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -180,7 +180,7 @@ Public NotInheritable Class CVBAFilter
 
         Try
 
-            InitializeParameters(nParamID, sName, enuParamType.enuFloat, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
 
             Exit Sub
@@ -195,7 +195,7 @@ Public NotInheritable Class CVBAFilter
 
         Try
 
-            InitializeParameters(nParamID, sName, enuParamType.enuInteger, CSng(nFixed))
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
 
             Exit Sub
@@ -204,7 +204,7 @@ Public NotInheritable Class CVBAFilter
         End Try
     End Sub
 
-    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+    Public Sub Param(ByVal nParamID As Int32, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements IVBAPlottable.Param
         Const sProcName As String = "Param"
         Dim sNativeStackTrace As String = String.Empty
 
@@ -225,7 +225,7 @@ Public NotInheritable Class CVBAFilter
 
             ' Each parameter ID must be registered before its display range and optimisation range
             ' are set for that ID.
-            InitializeParameters(nParamID, sName, enuParamType.enuFloat, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
             InitializeOptimization(nParamID, fMin, fMax, fIncrement, bOptimize)
 
@@ -241,7 +241,7 @@ Public NotInheritable Class CVBAFilter
 
         Try
 
-            InitializeParameters(nParamID, sName, enuParamType.enuInteger, CSng(nFixed))
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
             ' Integer minimum, maximum and increment are passed on as Single, for example 5, 50
             ' and 5.
@@ -264,7 +264,7 @@ Public NotInheritable Class CVBAFilter
 
                 ' The filter itself reports no plot type; drawing is done through _PlotMultiple in
                 ' Plot.
-                Return enuPlotType.enuNothing
+                Return enuPlotType.enuPlotTypeNone
 
                 Exit Property
             Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
@@ -316,7 +316,7 @@ Public NotInheritable Class CVBAFilter
         Select Case nCompileType
             ' Debug and compare compiles leave the current delegates in place; every other compile
             ' type rebinds them.
-            Case enuVBACompileProject.VBASCRIPT_DEBUG, enuVBACompileProject.VBASCRIPT_COMPARE
+            Case enuVBACompileProject.enuCompileAlerts, enuVBACompileProject.enuCompileDSSSignalRanks
             Case Else
                 GetDelegate()
         End Select
@@ -381,7 +381,7 @@ Public NotInheritable Class CVBAFilter
             '   This needs to done before updating the parameters (if any)
             '   because the update could potentially be dependent on
             '   oPlot and/or the bar being plotted
-            Call _PushObjects(enumVBAScriptType.enumVBABooleanFunction, oDP, nStartRec, nEndRec, Nothing, Nothing, enuSignals.enuNone, -1, -1, 0.0!, Nothing, Nothing)
+            Call _PushObjects(enumVBAScriptType.enuFilter, oDP, nStartRec, nEndRec, Nothing, Nothing, enuSignals.enuSignalsNone, -1, -1, 0.0!, Nothing, Nothing)
             Try
                 abData = mdelBooleanFunction.Invoke(afParams, False)
                 'parameters values must be assigned after calling functions delegate
@@ -448,7 +448,7 @@ Public NotInheritable Class CVBAFilter
 
             ' Unlike the data path, this push passes oPlot and this object, so the script's
             ' plotting calls have a target.
-            Call _PushObjects(enumVBAScriptType.enumVBABooleanFunction, oDP, oPlot, Nothing, enuSignals.enuNone, -1, -1, 0.0!, Me, Nothing, Nothing)
+            Call _PushObjects(enumVBAScriptType.enuFilter, oDP, oPlot, Nothing, enuSignals.enuSignalsNone, -1, -1, 0.0!, Me, Nothing, Nothing)
             Try
                 ' The plot flag is True here and False in GetBooleanDataWithParameters. The stored
                 ' parameter values are not refreshed by this call.

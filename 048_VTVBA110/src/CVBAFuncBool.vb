@@ -61,7 +61,7 @@ Public NotInheritable Class CVBAFuncBool
 #End Region
 
 #Region " IPlottable "
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
         Dim sMsg As String = String.Empty
 
         Try
@@ -74,7 +74,7 @@ Public NotInheritable Class CVBAFuncBool
         End Try
     End Sub
 
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
         Dim sMsg As String = String.Empty
 
         Try
@@ -100,7 +100,7 @@ Public NotInheritable Class CVBAFuncBool
     End Sub
 
 
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
         Dim sMsg As String = String.Empty
 
         Try
@@ -111,7 +111,7 @@ Public NotInheritable Class CVBAFuncBool
         End Try
     End Sub
 
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
         Dim sMsg As String = String.Empty
 
         Try
@@ -122,7 +122,7 @@ Public NotInheritable Class CVBAFuncBool
         End Try
     End Sub
 
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
         Dim sMsg As String = String.Empty
 
         Try
@@ -137,9 +137,9 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            ' Single parameters are registered as enuParamType.MAType, and Integer ones as
-            ' enuParamType.RSI.
-            InitializeParameters(nParamID, sName, enuParamType.MAType, fFixed)
+            ' Single parameters are registered as enuParamType.enuParamTypeFloat, and Integer ones as
+            ' enuParamType.enuParamTypeInteger.
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
@@ -149,13 +149,13 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            InitializeParameters(nParamID, sName, enuParamType.RSI, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
 
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
         Dim sMsg As String = String.Empty
 
         Try
@@ -169,7 +169,7 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            InitializeParameters(nParamID, sName, enuParamType.MAType, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -180,14 +180,14 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            InitializeParameters(nParamID, sName, enuParamType.RSI, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
             InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
 
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements IVBAPlottable.Param
         Dim sMsg As String = String.Empty
 
         Try
@@ -201,7 +201,7 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            InitializeParameters(nParamID, sName, enuParamType.MAType, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
             ' The optimizer steps from fMin to fMax by fIncrement, only when bOptimize is set. For
             ' example, 10 to 20 by 5 gives 10, 15 and 20.
@@ -215,7 +215,7 @@ Public NotInheritable Class CVBAFuncBool
         Dim sMsg As String = String.Empty
 
         Try
-            InitializeParameters(nParamID, sName, enuParamType.RSI, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
             InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
             InitializeOptimization(nParamID, nMin, nMax, nIncrement, bOptimize)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
@@ -315,7 +315,7 @@ Public NotInheritable Class CVBAFuncBool
             If mdelBooleanFunction IsNot Nothing AndAlso oDP IsNot Nothing AndAlso oDP.ArrClose IsNot Nothing AndAlso nStartRec >= 0 Then
                 ' The script reads its data context from the pushed objects. The pop in Finally
                 ' keeps the push/pop stack balanced even when the script throws.
-                _PushObjects(enumVBAScriptType.Indicator, oDP, nStartRec, nEndRec, Nothing, Nothing, Nothing, -1, -1, 0, anLongScore, anShortscore)
+                _PushObjects(enumVBAScriptType.enuIndicator, oDP, nStartRec, nEndRec, Nothing, Nothing, Nothing, -1, -1, 0, anLongScore, anShortscore)
                 Try
                     abData = mdelBooleanFunction.Invoke(afParams, False)
                     ' The last parameters used are copied, so GetBooleanData and Plot rerun the
@@ -363,7 +363,7 @@ Public NotInheritable Class CVBAFuncBool
             ' The plot flag True lets the script emit lines. They are drawn by _PlotMultiple, not
             ' taken from the returned array.
             If mdelBooleanFunction IsNot Nothing AndAlso oDP IsNot Nothing Then
-                _PushObjects(enumVBAScriptType.Indicator, oDP, oPlot, Nothing, Nothing, -1, -1, 0, Me, Nothing, Nothing)
+                _PushObjects(enumVBAScriptType.enuIndicator, oDP, oPlot, Nothing, Nothing, -1, -1, 0, Me, Nothing, Nothing)
                 Try
                     Dim ab() As Boolean = mdelBooleanFunction.Invoke(mafParamValue, True)
                     _PlotMultiple()

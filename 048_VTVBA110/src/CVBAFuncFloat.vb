@@ -174,8 +174,8 @@ Public NotInheritable Class CVBAFuncFloat
             End If
 
             'Start safecall
-            _PushObjects(enumVBAScriptType.Indicator, _
-                                oDP, Nothing, Nothing, enuSignals.Volume, _
+            _PushObjects(enumVBAScriptType.enuIndicator, _
+                                oDP, Nothing, Nothing, enuSignals.enuSignalsNone, _
                                 -1, -1, 0.0!, Nothing, Nothing)
 
             ' Every exception from script code is caught here and reported, not logged. The
@@ -206,7 +206,7 @@ Public NotInheritable Class CVBAFuncFloat
 
     End Function
 
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
         'DESCRIPTION: Set the number of parameters
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
@@ -219,7 +219,7 @@ Public NotInheritable Class CVBAFuncFloat
         End Try
     End Sub
 
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -229,7 +229,7 @@ Public NotInheritable Class CVBAFuncFloat
         End Try
     End Sub
 
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
         'DESCRIPTION: Set the function description
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
@@ -244,7 +244,7 @@ Public NotInheritable Class CVBAFuncFloat
         End Try
     End Sub
 
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
         'DESCRIPTION: Set the function short name
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
@@ -264,14 +264,14 @@ Public NotInheritable Class CVBAFuncFloat
     ''' Double arguments are narrowed with CSng and lose precision; for example, 1.23456789 is
     ''' stored as about 1.2345679.
     ''' </summary>
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
         'DESCRIPTION: Initialize a System Plot setting
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
 
         Try
             ' The parameter type recorded depends only on which overload is chosen. Integer
-            ' overloads record enuParamType.Numeric, while the Single and Double overloads record
+            ' overloads record enuParamType.enuParamTypeInteger, while the Single and Double overloads record
             ' a different type. Changing a script argument from 14 to 14.0 therefore changes the
             ' recorded type.
             Me.IVBAPlottable_Param(nParamID, sName, CSng(dblFixed))
@@ -288,7 +288,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Boolean, fFixed)
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
 
         Catch exThis As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -315,7 +315,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Numeric, CSng(nFixed))
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
 
         Catch exThis As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -335,7 +335,7 @@ Public NotInheritable Class CVBAFuncFloat
                      ByVal sName As String, _
                      ByVal dblFixed As Double, _
                      ByVal dblDisplayMin As Double, _
-                     ByVal dblDisplayMax As Double)
+                     ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
         'DESCRIPTION: Initialize a System Plot setting
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
@@ -355,7 +355,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Boolean, fFixed)
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             ' The display range is applied to the same nParamID after the parameter is
             ' initialized. The other range overloads keep this order.
             Me.InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
@@ -383,7 +383,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Numeric, CSng(nFixed))
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             Me.InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
 
         Catch exThis As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -410,7 +410,7 @@ Public NotInheritable Class CVBAFuncFloat
                      ByVal bOptimize As Boolean, _
                      ByVal dblMin As Double, _
                      ByVal dblMax As Double, _
-                     ByVal dblIncrement As Double)
+                     ByVal dblIncrement As Double) Implements IVBAPlottable.Param
         'DESCRIPTION: Initialize a System Plot setting
         '----------------------------------------------------------------
         Dim sNativeInfo As String = String.Empty
@@ -438,7 +438,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Boolean, fFixed)
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             Me.InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
             ' bOptimize comes last in this call but fifth in the method signature. The arguments
             ' must be matched by position, not copied in signature order.
@@ -479,7 +479,7 @@ Public NotInheritable Class CVBAFuncFloat
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Me.InitializeParameters(nParamID, sName, enuParamType.Numeric, CSng(nFixed))
+            Me.InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             Me.InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
             ' Integer range values are converted with CSng. For example, min 1, max 50 and
             ' increment 1 become 1.0, 50.0 and 1.0.
@@ -539,7 +539,7 @@ Public NotInheritable Class CVBAFuncFloat
         ' Release compiles return without refetching, so the delegates bound earlier stay in
         ' place.
         Select Case nCompileType
-            Case enuVBACompileProject.CPFS_Release, enuVBACompileProject.CPFS_CreatingRelease
+            Case enuVBACompileProject.enuCompileColorCharts, enuVBACompileProject.enuCompileSetups
                 Return
             Case Else
                 GetDelegate()

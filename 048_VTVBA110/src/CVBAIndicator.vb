@@ -67,8 +67,8 @@ Public NotInheritable Class CVBAIndicator
     ' These compile types leave the delegates as they are. Every other compile type, including
     ' ones added later, rebinds them.
     Select Case nCompileType
-      Case enuVBACompileProject.Library, enuVBACompileProject.GDCalculate, enuVBACompileProject.Signal, _
-           enuVBACompileProject.Stop, enuVBACompileProject.Alert, enuVBACompileProject.Report
+      Case enuVBACompileProject.enuCompileLists, enuVBACompileProject.enuCompileDynamicTrends, enuVBACompileProject.enuCompileDSSSignalRanks, _
+           enuVBACompileProject.enuCompileTradeScopes, enuVBACompileProject.enuCompileAlerts, enuVBACompileProject.enuCompileColorCharts
       Case Else
         GetDelegate()
     End Select
@@ -113,7 +113,7 @@ Public NotInheritable Class CVBAIndicator
     End If
   End Sub
 
-  Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+  Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
     Dim sNativeStack As String = String.Empty
     Try
       Me.NumParameters = nNumParameters
@@ -123,7 +123,7 @@ Public NotInheritable Class CVBAIndicator
     End Try
   End Sub
 
-  Public Sub Description(ByVal sDescription As String)
+  Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
     Dim sNativeStack As String = String.Empty
     Try
       InitializeDescription(LibraryID, Name, MyBase.ShortName, sDescription)
@@ -133,7 +133,7 @@ Public NotInheritable Class CVBAIndicator
     End Try
   End Sub
 
-  Public Sub ShortName(ByVal sShortName As String)
+  Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
     Dim sNativeStack As String = String.Empty
     Try
       InitializeDescription(LibraryID, Name, sShortName, MyBase.Description)
@@ -143,7 +143,7 @@ Public NotInheritable Class CVBAIndicator
     End Try
   End Sub
 
-  Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+  Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
     Dim sNativeStack As String = String.Empty
     Try
       ' The Double overloads narrow every value to Single, so 0.1 is stored as about 0.100000001.
@@ -160,7 +160,7 @@ Public NotInheritable Class CVBAIndicator
       ' A parameter that already exists for this ID and name keeps its current value. The fixed
       ' value given here is only the initial default.
       If IsParameterInitialized(nParamID, sName, Me) Then Exit Sub
-      InitializeParameters(nParamID, sName, enuParamType.Float, CSng(fFixed))
+      InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -171,14 +171,14 @@ Public NotInheritable Class CVBAIndicator
     Dim sNativeStack As String = String.Empty
     Try
       If IsParameterInitialized(nParamID, sName, Me) Then Exit Sub
-      InitializeParameters(nParamID, sName, enuParamType.Int, CSng(nFixed))
+      InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
     End Try
   End Sub
 
-  Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+  Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
     Dim sNativeStack As String = String.Empty
     Try
       IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax))
@@ -195,7 +195,7 @@ Public NotInheritable Class CVBAIndicator
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
       ' The fixed value is only set the first time. Display limits are reapplied on every call, so
       ' later script values replace earlier ones.
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.Float, CSng(fFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
       InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -208,7 +208,7 @@ Public NotInheritable Class CVBAIndicator
     Dim sNativeStack As String = String.Empty
     Try
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.Int, CSng(nFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
       InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -218,7 +218,7 @@ Public NotInheritable Class CVBAIndicator
 
   Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, _
           ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, _
-          ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+          ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements IVBAPlottable.Param
     Dim sNativeStack As String = String.Empty
     Try
       IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax), bOptimize, CSng(dblMin), CSng(dblMax), CSng(dblIncrement))
@@ -234,7 +234,7 @@ Public NotInheritable Class CVBAIndicator
     Dim sNativeStack As String = String.Empty
     Try
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.Float, CSng(fFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
       InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
       ' The optimisation range and flag are also reapplied on every call, unlike the fixed value.
       InitializeOptimization(nParamID, fMin, fMax, fIncrement, bOptimize)
@@ -250,7 +250,7 @@ Public NotInheritable Class CVBAIndicator
     Dim sNativeStack As String = String.Empty
     Try
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.Int, CSng(nFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
       InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
       InitializeOptimization(nParamID, nMin, nMax, nIncrement, bOptimize)
     Catch exThis As Exception When _
@@ -262,7 +262,7 @@ Public NotInheritable Class CVBAIndicator
   ''' <summary>
   ''' Used in VBA indicator's NewSimulation method to pass number and names of lines.
   ''' </summary>
-  Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+  Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
     Dim sNativeStack As String = String.Empty
     Try
       ' Nothing happens only when Nothing is passed explicitly. Calling with no names passes an
@@ -298,7 +298,7 @@ Public NotInheritable Class CVBAIndicator
       If oDP Is Nothing Then Return False
       ' The script reads its data through this pushed context. The Finally below pops it, so the
       ' context stack stays balanced even when the script throws.
-      _PushObjects(enumVBAScriptType.Indicator, oDP, Nothing, Nothing, enuSignals.None, -1, -1, 0, Nothing, Nothing)
+      _PushObjects(enumVBAScriptType.enuIndicator, oDP, Nothing, Nothing, enuSignals.enuSignalsNone, -1, -1, 0, Nothing, Nothing)
       Try
         ' The plot flag is False here because entry-filter values are computed without drawing.
         afLongIndicator = mdelIndicator.Invoke(mafParamValue, False)
@@ -327,7 +327,7 @@ Public NotInheritable Class CVBAIndicator
       If oDP Is Nothing Then Exit Sub
       ' Unlike the entry-filter path, this passes the plot target and this object into the
       ' context.
-      _PushObjects(enumVBAScriptType.Indicator, oDP, oPlot, Nothing, enuSignals.None, -1, -1, 0, Me, Nothing, Nothing)
+      _PushObjects(enumVBAScriptType.enuIndicator, oDP, oPlot, Nothing, enuSignals.enuSignalsNone, -1, -1, 0, Me, Nothing, Nothing)
       Dim afPlotArray() As Single
       Try
         afPlotArray = mdelIndicator.Invoke(mafParamValue, True)
@@ -346,9 +346,9 @@ Public NotInheritable Class CVBAIndicator
           Try
             ' Dual indicators are drawn on the price chart along with Price indicators. Any type
             ' other than Price, Dual or Volume goes to a separate chart through _modPlot.
-            If IndicatorType = enuIndicatorType.Price OrElse IndicatorType = enuIndicatorType.Dual Then
+            If IndicatorType = enuIndicatorType.enuIndicatorTypePriceBased OrElse IndicatorType = enuIndicatorType.enuIndicatorTypePriceEnvelope Then
               PlotPrice("Default", afPlotArray)
-            ElseIf IndicatorType = enuIndicatorType.Volume Then
+            ElseIf IndicatorType = enuIndicatorType.enuIndicatorTypeVolumeBased Then
               PlotVolume("Default", afPlotArray)
             Else
               _modPlot.Plot("Default", afPlotArray)

@@ -52,10 +52,10 @@ Public NotInheritable Class CVBAMeasurement
         ' These stop, load and save events keep the current delegate. Every other compile event
         ' fetches it again.
         Select Case nCompileType
-            Case ZenveLor.enuVBACompileProject.CVBCOMPILE_PROJECT_EDIT_STOP, _
-                 ZenveLor.enuVBACompileProject.CVBCOMPILE_PROJECT_LOAD_SYSTEM, _
-                 ZenveLor.enuVBACompileProject.CVBCOMPILE_PROJECT_SAVE_SYSTEM, _
-                 ZenveLor.enuVBACompileProject.CVBCOMPILE_PROJECT_DEBUG_STOP
+            Case ZenveLor.enuVBACompileProject.enuCompileTradeScopes, _
+                 ZenveLor.enuVBACompileProject.enuCompileSetups, _
+                 ZenveLor.enuVBACompileProject.enuCompileColorCharts, _
+                 ZenveLor.enuVBACompileProject.enuCompileAlerts
 
             Case Else
                 GetDelegate()
@@ -242,7 +242,7 @@ Public NotInheritable Class CVBAMeasurement
             ' The script reads its data through the pushed objects. Every push is paired with
             ' _PopObjects in a Finally block, so the stack stays balanced even when the script
             ' throws.
-            _PushObjects(ZenveLor.enumVBAScriptType.enuScriptMeasurement, oCopyDP)
+            _PushObjects(ZenveLor.enumVBAScriptType.enuMeasurement, oCopyDP)
             Dim bReturn As Boolean
             ' The script returns a whole array, and only element lRec is kept. A script exception
             ' is recorded as a runtime error for the symbol and makes the call return False.
@@ -266,7 +266,7 @@ Public NotInheritable Class CVBAMeasurement
                 ' that index goes negative.
                 Dim oCopyDP1 As ZenveLor.COTDPBase = CType(oCopyDP.Copy(oCopyDP.NumRec - BARS_BACK), ZenveLor.COTDPBase)
 
-                _PushObjects(ZenveLor.enumVBAScriptType.enuScriptMeasurement, oCopyDP1)
+                _PushObjects(ZenveLor.enumVBAScriptType.enuMeasurement, oCopyDP1)
                 Try
                     ' From VB script
                     fGhostValue = mdelMeasurement(oCopyDP1.NumRec - 1)(oCopyDP1.NumRec - 1)
@@ -317,7 +317,7 @@ Public NotInheritable Class CVBAMeasurement
             Dim oCopyDP As ZenveLor.COTDPBase = DirectCast(oDP, ZenveLor.COTDPBase)
 
 
-            _PushObjects(ZenveLor.enumVBAScriptType.enuScriptMeasurement, oCopyDP)
+            _PushObjects(ZenveLor.enumVBAScriptType.enuMeasurement, oCopyDP)
             Dim bReturn As Boolean
             Try
                 With oCopyDP

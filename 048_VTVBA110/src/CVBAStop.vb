@@ -70,12 +70,12 @@ Public NotInheritable Class CVBAStop
     ''' </summary>
     Private Sub UpdateDelegate(ByVal nCompileType As enuVBACompileProject) Implements ICompileNotification.UpdateDelegate
         Select Case nCompileType
-            Case enuVBACompileProject.VBACOMPILEPROJECT_IND        'these types do not update this object type
-            Case enuVBACompileProject.VBACOMPILEPROJECT_MORPH
-            Case enuVBACompileProject.VBACOMPILEPROJECT_SIGGEN
-            Case enuVBACompileProject.VBACOMPILEPROJECT_PORT
-            Case enuVBACompileProject.VBACOMPILEPROJECT_LIB
-            Case enuVBACompileProject.VBACOMPILEPROJECT_YIELD
+            Case enuVBACompileProject.enuCompileQuickIndicators        'these types do not update this object type
+            Case enuVBACompileProject.enuCompileColorCharts
+            Case enuVBACompileProject.enuCompileDSSSignalRanks
+            Case enuVBACompileProject.enuCompileOptionTargets
+            Case enuVBACompileProject.enuCompileLists
+            Case enuVBACompileProject.enuCompileDynamicTrends
             Case Else
                 GetDelegate()
         End Select
@@ -122,7 +122,7 @@ Public NotInheritable Class CVBAStop
 
 #End Region
 
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
         Dim sNativeInfo As String = String.Empty
         Try
             NumParameters = nNumParameters
@@ -132,7 +132,7 @@ Public NotInheritable Class CVBAStop
         End Try
     End Sub
 
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
         Dim sNativeInfo As String = String.Empty
         Try
             ' A Nothing name array leaves the display settings unchanged.
@@ -159,7 +159,7 @@ Public NotInheritable Class CVBAStop
         End Try
     End Sub
 
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
         Dim sNativeInfo As String = String.Empty
         Try
             ' The current short name is passed back so that setting the description keeps it.
@@ -170,7 +170,7 @@ Public NotInheritable Class CVBAStop
         End Try
     End Sub
 
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
         Dim sNativeInfo As String = String.Empty
         Try
             ' The current description is passed back so that setting the short name keeps it.
@@ -185,7 +185,7 @@ Public NotInheritable Class CVBAStop
     ''' Double overloads narrow every value to Single with CSng, so values beyond Single
     ''' precision are rounded.
     ''' </summary>
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
             IVBAPlottable_Param(nParamID, sName, CSng(dblFixed))
@@ -199,7 +199,7 @@ Public NotInheritable Class CVBAStop
             Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_FLOAT, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -210,7 +210,7 @@ Public NotInheritable Class CVBAStop
             Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_INTEGER, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -218,7 +218,7 @@ Public NotInheritable Class CVBAStop
     End Sub
 
     Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, _
-            ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+            ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
             IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax))
@@ -231,7 +231,7 @@ Public NotInheritable Class CVBAStop
             ByVal fDisplayMin As Single, ByVal fDisplayMax As Single) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_FLOAT, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             ' The display range is applied after the parameter with the same ID has been
             ' registered.
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
@@ -245,7 +245,7 @@ Public NotInheritable Class CVBAStop
             ByVal nDisplayMin As Integer, ByVal nDisplayMax As Integer) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_INTEGER, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
             InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
@@ -255,7 +255,7 @@ Public NotInheritable Class CVBAStop
 
     Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, _
             ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, ByVal bOptimize As Boolean, _
-            ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+            ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
             IVBAPlottable_Param(nParamID, sName, CSng(dblFixed), CSng(dblDisplayMin), CSng(dblDisplayMax), _
@@ -270,7 +270,7 @@ Public NotInheritable Class CVBAStop
             ByVal fMin As Single, ByVal fMax As Single, ByVal fIncrement As Single) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_FLOAT, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
             ' The optimisation range and increment are stored for this parameter ID, together
             ' with whether it is optimised.
@@ -286,7 +286,7 @@ Public NotInheritable Class CVBAStop
             ByVal nMin As Integer, ByVal nMax As Integer, ByVal nIncrement As Integer) Implements IVBAPlottable.Param
         Dim sNativeInfo As String = String.Empty
         Try
-            InitializeParameters(nParamID, sName, enuParamType.PARAMTYPE_INTEGER, nFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, nFixed)
             InitializeParameterDisplaySettings(nParamID, nDisplayMin, nDisplayMax)
             InitializeOptimization(nParamID, nMin, nMax, nIncrement, bOptimize)
 
@@ -309,7 +309,7 @@ Public NotInheritable Class CVBAStop
             ' The script context must be pushed before the script runs and popped on each exit
             ' path. A script exception is recorded against the symbol and file, and tExitInfo
             ' is left untouched.
-            _PushObjects(enumVBAScriptType.VBA_SCRIPT_PRICEMODEL, oDP, Nothing, Nothing, IIf(bLong, enuSignals.SIGNALS_BUY, enuSignals.SIGNALS_SELL), _
+            _PushObjects(enumVBAScriptType.enuStop, oDP, Nothing, Nothing, IIf(bLong, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), _
                     lEntryRec, tExitInfo.nExitBar, fEntryValue, anLongAdvisor, anShortAdvisor)   'initialize before calculation
             Try
                 ' The plot flag is False, so the script runs for calculation only.
@@ -325,7 +325,7 @@ Public NotInheritable Class CVBAStop
             ' read at that bar.
             If Signal._ExitSet Then
                 tExitInfo.nExitBar = Signal._StopExitRecord
-                tExitInfo.nSigExit = enuStops.OT_EXTSTOP
+                tExitInfo.nSigExit = enuStops.enuStopUserDefined
             End If
             ' The script's level arrays are indexed by bar, so nExitBar must lie within them.
             ' The "next" levels round an already rounded value, so they always equal the
@@ -361,7 +361,7 @@ Public NotInheritable Class CVBAStop
                 ' receives the previous trade's exit bar (0 on the first call). Errors are
                 ' caught per trade, so one failing trade does not stop the rest from plotting.
                 Do While .GetNextTrade(nExitBar, nEntryBar, nExitBar, nCode, nEntryStopBar, fEntryLevel, bBuy)
-                    _PushObjects(enumVBAScriptType.VBA_SCRIPT_PRICEMODEL, oDP, oPlot, Nothing, IIf(bBuy, enuSignals.SIGNALS_BUY, enuSignals.SIGNALS_SELL), _
+                    _PushObjects(enumVBAScriptType.enuStop, oDP, oPlot, Nothing, IIf(bBuy, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), _
                             nEntryBar, nExitBar, fEntryLevel, Me, anLongAdvisor, anShortAdvisor)
                     Try
                         ' The plot flag is True here. If the script drew nothing, the default

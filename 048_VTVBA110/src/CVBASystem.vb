@@ -94,12 +94,12 @@ Public NotInheritable Class CVBASystem
         ' every other compile type rebinds them. Strategy and technical formula compiles are
         ' among the ignored ones.
         Select Case nCompileType
-            Case enuVBACompileProject.prjVBACompileIndicator, _
-                 enuVBACompileProject.prjVBACompileRankFunction, _
-                 enuVBACompileProject.prjVBACompileFilter, _
-                 enuVBACompileProject.prjVBACompileStop, _
-                 enuVBACompileProject.prjVBACompileStrategy, _
-                 enuVBACompileProject.prjVBACompileTechnicalFormula
+            Case enuVBACompileProject.enuCompileQuickIndicators, _
+                 enuVBACompileProject.enuCompileDSSSignalRanks, _
+                 enuVBACompileProject.enuCompileDSSMarketFilters, _
+                 enuVBACompileProject.enuCompileTradeScopes, _
+                 enuVBACompileProject.enuCompileAlerts, _
+                 enuVBACompileProject.enuCompileLists
             Case Else
                 GetDelegate()
         End Select
@@ -174,7 +174,7 @@ Public NotInheritable Class CVBASystem
 
     ''' SetNumParameters
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub SetNumParameters(ByVal nNumParameters As Integer)
+    Public Sub SetNumParameters(ByVal nNumParameters As Integer) Implements IVBAPlottable.SetNumParameters
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -187,7 +187,7 @@ Public NotInheritable Class CVBASystem
 
     ''' InitLineNames
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String)
+    Public Sub InitLineNames(ByVal nNumLines As Integer, ByVal ParamArray asLineNames() As String) Implements IVBAPlottable.InitLineNames
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -220,7 +220,7 @@ Public NotInheritable Class CVBASystem
     End Sub
     ''' Description
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub Description(ByVal sDescription As String)
+    Public Sub Description(ByVal sDescription As String) Implements IVBAPlottable.Description
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -235,7 +235,7 @@ Public NotInheritable Class CVBASystem
 
     ''' ShortName
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub ShortName(ByVal sShortName As String)
+    Public Sub ShortName(ByVal sShortName As String) Implements IVBAPlottable.ShortName
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -248,7 +248,7 @@ Public NotInheritable Class CVBASystem
 
     ''' Param
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double) Implements IVBAPlottable.Param
 
         Dim sNativeStack As String = String.Empty
 
@@ -270,7 +270,7 @@ Public NotInheritable Class CVBASystem
             ' An already initialised parameter keeps its current value, so the script's
             ' default does not overwrite it when _Init runs again.
             If (IsParameterInitialized(nParamID, sName, Me) = True) Then Return
-            InitializeParameters(nParamID, sName, enuParamType.prjParamNumeric, fFixed)
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & _
                                  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -286,7 +286,7 @@ Public NotInheritable Class CVBASystem
             ' Integer parameters are stored as Single and tagged prjParamInteger. Whole
             ' numbers above 2^24 (16,777,216) are not held exactly after CSng, so 16,777,217
             ' is stored as 16,777,216.
-            InitializeParameters(nParamID, sName, enuParamType.prjParamInteger, CSng(nFixed))
+            InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & _
                                  "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -294,7 +294,7 @@ Public NotInheritable Class CVBASystem
     End Sub
     ''' Param
     ''' <summary>Symbol property for _System function.</summary>
-    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double)
+    Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double) Implements IVBAPlottable.Param
 
         Dim sNativeStack As String = String.Empty
 
@@ -314,7 +314,7 @@ Public NotInheritable Class CVBASystem
             Dim bNotInitialized As Boolean = (IsParameterInitialized(nParamID, sName, Me) = False)
 
             If (bNotInitialized = True) Then
-                InitializeParameters(nParamID, sName, enuParamType.prjParamNumeric, fFixed)
+                InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             End If
             ' The display range is applied on every call, even when the parameter already
             ' existed and its value was left alone.
@@ -333,7 +333,7 @@ Public NotInheritable Class CVBASystem
             Dim bNotInitialized As Boolean = (IsParameterInitialized(nParamID, sName, Me) = False)
 
             If (bNotInitialized = True) Then
-                InitializeParameters(nParamID, sName, enuParamType.prjParamInteger, CSng(nFixed))
+                InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             End If
             InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
@@ -344,7 +344,7 @@ Public NotInheritable Class CVBASystem
     ''' Param
     ''' <summary>Symbol property for _System function.</summary>
     Public Sub Param(ByVal nParamID As Integer, ByVal sName As String, ByVal dblFixed As Double, ByVal dblDisplayMin As Double, ByVal dblDisplayMax As Double, _
-                     ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double)
+                     ByVal bOptimize As Boolean, ByVal dblMin As Double, ByVal dblMax As Double, ByVal dblIncrement As Double) Implements IVBAPlottable.Param
 
         Dim sNativeStack As String = String.Empty
 
@@ -366,7 +366,7 @@ Public NotInheritable Class CVBASystem
             Dim bNotInitialized As Boolean = (IsParameterInitialized(nParamID, sName, Me) = False)
 
             If (bNotInitialized = True) Then
-                InitializeParameters(nParamID, sName, enuParamType.prjParamNumeric, fFixed)
+                InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
             End If
             InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
             ' The optimisation range and flag are likewise reapplied on every call, after the
@@ -389,7 +389,7 @@ Public NotInheritable Class CVBASystem
             Dim bNotInitialized As Boolean = (IsParameterInitialized(nParamID, sName, Me) = False)
 
             If (bNotInitialized = True) Then
-                InitializeParameters(nParamID, sName, enuParamType.prjParamInteger, CSng(nFixed))
+                InitializeParameters(nParamID, sName, enuParamType.enuParamTypeInteger, CSng(nFixed))
             End If
             InitializeParameterDisplaySettings(nParamID, CSng(nDisplayMin), CSng(nDisplayMax))
             InitializeOptimization(nParamID, CSng(nMin), CSng(nMax), CSng(nIncrement), bOptimize)
@@ -412,7 +412,7 @@ Public NotInheritable Class CVBASystem
             If (oDP Is Nothing) Then Return
             ' The context pushed here is what the script reads from. It has no plot and covers
             ' records nStartRec to nEndRec.
-            _modMain._PushObjects(enumVBAScriptType.prjScriptSystemCode, oDP, Nothing, oSignals, Nothing, nStartRec, nEndRec, 0, Me, Nothing, Nothing)
+            _modMain._PushObjects(enumVBAScriptType.enuSystem, oDP, Nothing, oSignals, Nothing, nStartRec, nEndRec, 0, Me, Nothing, Nothing)
 
             Try
                 mdelSystem.Invoke(mafParamValue, False)
@@ -439,7 +439,7 @@ Public NotInheritable Class CVBASystem
             If (mdelSystem Is Nothing) Then Return
             If (oDP Is Nothing) Then Return
             ' Plotting always covers every record, so 250 records give the range 0 to 249.
-            _modMain._PushObjects(enumVBAScriptType.prjScriptSystemCode, oDP, oPlot, oSignals, Nothing, 0, oDP.NumRec - 1, 0, Me, Nothing, Nothing)
+            _modMain._PushObjects(enumVBAScriptType.enuSystem, oDP, oPlot, oSignals, Nothing, 0, oDP.NumRec - 1, 0, Me, Nothing, Nothing)
 
             Try
                 mdelSystem.Invoke(mafParamValue, True)

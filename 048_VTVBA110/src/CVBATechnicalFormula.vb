@@ -56,10 +56,10 @@ Public Class CVBATechnicalFormula
     Private Sub UpdateDelegate(ByVal nCompileType As enuVBACompileProject) Implements ICompileNotification.UpdateDelegate
         ' Strategy and technical formula compiles rebind here, unlike in CVBASystem.
         Select Case nCompileType
-            Case enuVBACompileProject.prjVBACompileIndicator, _
-                 enuVBACompileProject.prjVBACompileRankFunction, _
-                 enuVBACompileProject.prjVBACompileFilter, _
-                 enuVBACompileProject.prjVBACompileStop
+            Case enuVBACompileProject.enuCompileQuickIndicators, _
+                 enuVBACompileProject.enuCompileDSSSignalRanks, _
+                 enuVBACompileProject.enuCompileDSSMarketFilters, _
+                 enuVBACompileProject.enuCompileTradeScopes
             Case Else
                 GetDelegate()
         End Select
@@ -111,7 +111,7 @@ Public Class CVBATechnicalFormula
             If (oDP Is Nothing) Then Return False
 
             ' The script runs against records nStartRec to nEndRec of oDP.
-            _modMain._PushObjects(enumVBAScriptType.prjScriptTechnicalFormula, oDP, nStartRec, nEndRec, Nothing, Nothing, Nothing, -1, -1, 0, Nothing, Nothing)
+            _modMain._PushObjects(enumVBAScriptType.enuTechFormula, oDP, nStartRec, nEndRec, Nothing, Nothing, Nothing, -1, -1, 0, Nothing, Nothing)
 
             Dim bRVal As Boolean
 

@@ -132,7 +132,7 @@ Public Class CIDE
             End If
 
             ' enuFirstTimeUse1 builds Global, then custom projects and quick indicators.
-            Return Compile(enuVBACompileProject.enuFirstTimeUse1, "", False, False, False, False, Date.MinValue, sErrorLog)
+            Return Compile(enuVBACompileProject.enuCompileAllUserDefinedGlobal, "", False, False, False, False, Date.MinValue, sErrorLog)
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFilter, False)
@@ -289,7 +289,7 @@ Public Class CIDE
             End If
 
             ' Subscribers are told even when the ProgID is empty.
-            For nNotify = enumNotifyPriority.enuLast To enumNotifyPriority.enuFirst Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptDeleted(nType, sScriptID)
@@ -386,7 +386,7 @@ Public Class CIDE
 
                 mfrmIDE.Initialize(bAuthorizedPro)
 
-                mfrmIDE.SetFiles(GetScriptFiles(enumVBAScriptType.enuProject), bAuthorizedPro)
+                mfrmIDE.SetFiles(GetScriptFiles(enumVBAScriptType.enuAny), bAuthorizedPro)
             End If
 
             mfrmIDE.Show()
@@ -522,7 +522,7 @@ Public Class CIDE
         Dim sErrorLog As String = Nothing
 
         Try
-            CompileAll = Compile(enuVBACompileProject.enuAll, "", bDebug, False, False, bForce, Date.MinValue, sErrorLog)
+            CompileAll = Compile(enuVBACompileProject.enuCompileAll, "", bDebug, False, False, bForce, Date.MinValue, sErrorLog)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFilter, False)
         End Try
@@ -534,7 +534,7 @@ Public Class CIDE
     ''' every build and parse message. When the exception filter accepts an exception, it is logged
     ''' and the function returns False, its default value.
     ''' </summary>
-    Public Function Compile(ByVal nCompileType As enuVBACompileProject, ByVal sProject As String, ByVal bDebug As Boolean, ByVal bStrict As Boolean, ByVal bAllowPartialCompile As Boolean, ByVal bForce As Boolean, ByVal dKnownModified As Date, ByRef sErrorLog As String) As Boolean
+    Public Function Compile(ByVal nCompileType As enuVBACompileProject, ByVal sProject As String, ByVal bDebug As Boolean, ByVal bStrict As Boolean, ByVal bAllowPartialCompile As Boolean, ByVal bForce As Boolean, ByVal dKnownModified As Date, ByRef sErrorLog As String) As Boolean Implements ICIDE.Compile
 
         '**********************************************************************
         '* Procedure:  Compile
@@ -554,7 +554,7 @@ Public Class CIDE
 
             ' A full build clears Temp, including the stats file, so every project rebuilds even
             ' without bForce. Dlls and pdbs that a registered compiler still uses are kept.
-            If nCompileType = enuVBACompileProject.enuAll Then
+            If nCompileType = enuVBACompileProject.enuCompileAll Then
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY) Then
                     DeleteAllVBAFiles(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, "*", True, mcolVBCompilers)
                     'Delete any leftover files
@@ -564,7 +564,7 @@ Public Class CIDE
             mfrmIDE.SwitchToTab(frmIDE.enuSwitchToTab.enuBuild)
             ' A strategy build adds to the existing build, runtime and debug output instead of
             ' clearing it.
-            If nCompileType <> enuVBACompileProject.enuStrategy Then
+            If nCompileType <> enuVBACompileProject.enuCompileStrategies Then
                 mfrmIDE.ShowBuildMessage("", False)
                 mfrmIDE.ShowRuntimeMessage("", False)
                 mfrmIDE.ShowDebugMessage("", False)
@@ -578,22 +578,22 @@ Public Class CIDE
             ' Delegates are rebound only for types whose compiled code is reached through compile
             ' notifications. The types listed here and below skip that step.
             Select Case nCompileType
-                Case enuVBACompileProject.enuColorChart
-                Case enuVBACompileProject.enuSetup
-                Case enuVBACompileProject.enuDynamicTrend
+                Case enuVBACompileProject.enuCompileColorCharts
+                Case enuVBACompileProject.enuCompileSetups
+                Case enuVBACompileProject.enuCompileDynamicTrends
                 Case Else
                     Select Case nCompileType
-                        Case enuVBACompileProject.enuList, enuVBACompileProject.enuDSSMarketFilter
+                        Case enuVBACompileProject.enuCompileLists, enuVBACompileProject.enuCompileDSSMarketFilters
                             'Do not update delegates for these dlls
                         Case Else
-                            If nCompileType <> enuVBACompileProject.enuDSSSignalRank AndAlso nCompileType <> enuVBACompileProject.enuOptionTarget AndAlso nCompileType <> enuVBACompileProject.enuAlert AndAlso nCompileType <> enuVBACompileProject.enuQuickIndicator AndAlso nCompileType <> enuVBACompileProject.enuFilterScript Then
+                            If nCompileType <> enuVBACompileProject.enuCompileDSSSignalRanks AndAlso nCompileType <> enuVBACompileProject.enuCompileOptionTargets AndAlso nCompileType <> enuVBACompileProject.enuCompileAlerts AndAlso nCompileType <> enuVBACompileProject.enuCompileQuickIndicators AndAlso nCompileType <> enuVBACompileProject.enuCompileTradeScopes Then
                                 UpdateDelegates(nCompileType)
                             End If
                     End Select
             End Select
 
             ' Only these compile types send change notifications to script subscribers.
-            If nCompileType = enuVBACompileProject.enuAll OrElse nCompileType = enuVBACompileProject.enuProjects OrElse nCompileType = enuVBACompileProject.enuFirstTimeUse1 OrElse nCompileType = enuVBACompileProject.enuGlobal OrElse nCompileType = enuVBACompileProject.enuQuickIndicator OrElse nCompileType = enuVBACompileProject.enuProject Then _
+            If nCompileType = enuVBACompileProject.enuCompileAll OrElse nCompileType = enuVBACompileProject.enuCompileAllUserDefined OrElse nCompileType = enuVBACompileProject.enuCompileAllUserDefinedGlobal OrElse nCompileType = enuVBACompileProject.enuCompileGlobal OrElse nCompileType = enuVBACompileProject.enuCompileQuickIndicators OrElse nCompileType = enuVBACompileProject.enuCompileUserDefined Then _
                 NotifyAllChanges()
 
             goMouse.Done()
@@ -678,71 +678,71 @@ Public Class CIDE
         Dim nCount As Integer
 
         Select Case nCompileType
-            Case enuVBACompileProject.enuGlobal
+            Case enuVBACompileProject.enuCompileGlobal
 
                 'Global compile
                 bCurrentSuccess = CompileDLL(msGLOBAL, msGLOBAL, GetScriptFilesForProject(nCompileType, sProject), nCompileType, False, False, bDebug, bStrict, bAllowPartialCompile, True, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuFirstTimeUse
+            Case enuVBACompileProject.enuCompileOuterloop
 
                 'OmniPilot compile
                 bCurrentSuccess = CompileDLL("OmniPilot", "OmniPilot", GetScriptFilesForProject(nCompileType, sProject), nCompileType, False, False, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuProject
+            Case enuVBACompileProject.enuCompileUserDefined
 
                 'User-defined project compile
                 bCurrentSuccess = CompileDLL(sProject, sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, False, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuStrategy
+            Case enuVBACompileProject.enuCompileStrategies
 
                 bCurrentSuccess = CompileDLL("Strategies" & sProject, "Strategies - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuList
+            Case enuVBACompileProject.enuCompileLists
 
                 ' List folders carry encoded names; the decoded form is used only for display.
                 bCurrentSuccess = CompileDLL(sProject, RestoreFromUniqueVBAIdentifier(sProject), GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuColorChart
+            Case enuVBACompileProject.enuCompileColorCharts
 
                 bCurrentSuccess = CompileDLL("ColorCharts" & sProject, "ColorCharts - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuTradePlan
+            Case enuVBACompileProject.enuCompileTradePlans
 
                 'Trade Plan script compile
                 bCurrentSuccess = CompileDLL("TradePlans" & sProject, "TradePlans - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuSetup
+            Case enuVBACompileProject.enuCompileSetups
 
                 bCurrentSuccess = CompileDLL("Setups" & sProject, "Setups - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuDynamicTrend
+            Case enuVBACompileProject.enuCompileDynamicTrends
 
                 bCurrentSuccess = CompileDLL("DynamicTrends" & sProject, "DynamicTrends - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuDSSSignalRank
+            Case enuVBACompileProject.enuCompileDSSSignalRanks
 
                 bCurrentSuccess = CompileDLL("DSSSignalRanks" & sProject, "SignalRanks - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuDSSMarketFilter
+            Case enuVBACompileProject.enuCompileDSSMarketFilters
 
                 bCurrentSuccess = CompileDLL("DSSMarketFilters" & sProject, "MarketFilters - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuOptionTarget
+            Case enuVBACompileProject.enuCompileOptionTargets
 
                 bCurrentSuccess = CompileDLL(sProject, sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuFilterScript
+            Case enuVBACompileProject.enuCompileTradeScopes
 
                 bCurrentSuccess = CompileDLL("TradeScopes" & sProject, "TradeScopes - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuAlert
+            Case enuVBACompileProject.enuCompileAlerts
 
                 bCurrentSuccess = CompileDLL("Alerts" & sProject, "Alerts - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
-            Case enuVBACompileProject.enuQuickIndicator
+            Case enuVBACompileProject.enuCompileQuickIndicators
 
                 bCurrentSuccess = CompileDLL("QuickIndicators" & sProject, "QuickIndicators - " & sProject, GetScriptFilesForProject(nCompileType, sProject), nCompileType, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuProjects
+            Case enuVBACompileProject.enuCompileAllUserDefined
 
                 'Compiles all custom projects. There is a dll for each of the directories under VBA
                 asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY)
@@ -752,13 +752,13 @@ Public Class CIDE
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
                         ' And rather than AndAlso, so a failed project does not stop the remaining
                         ' folders from compiling; the result is False if any one of them failed.
-                        bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, sProject, GetScriptFilesForProject(enuVBACompileProject.enuProject, sProject), enuVBACompileProject.enuProject, True, False, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, sProject, GetScriptFilesForProject(enuVBACompileProject.enuCompileUserDefined, sProject), enuVBACompileProject.enuCompileUserDefined, True, False, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     End If
                 Next nCount
                 'Compile Quick indicators
-                bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuQuickIndicator, String.Empty, bDebug, bStrict, False, Date.MinValue, bForce, sErrorLog)
+                bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileQuickIndicators, String.Empty, bDebug, bStrict, False, Date.MinValue, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuStrategies
+            Case enuVBACompileProject.enuCompileAllStrategies
 
                 'Compiles all strategies
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES) Then
@@ -766,11 +766,11 @@ Public Class CIDE
 
                     For nCount = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
-                        bCurrentSuccess = bCurrentSuccess And CompileDLL("Strategies" & sProject, "Strategies - " & sProject, GetScriptFilesForProject(enuVBACompileProject.enuStrategy, sProject), enuVBACompileProject.enuStrategy, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLL("Strategies" & sProject, "Strategies - " & sProject, GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, sProject), enuVBACompileProject.enuCompileStrategies, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
 
-            Case enuVBACompileProject.enuLists
+            Case enuVBACompileProject.enuCompileAllLists
 
                 'Compiles all lists
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS) Then
@@ -778,11 +778,11 @@ Public Class CIDE
 
                     For nCount = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
-                        bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, RestoreFromUniqueVBAIdentifier(sProject), GetScriptFilesForProject(enuVBACompileProject.enuList, sProject), enuVBACompileProject.enuList, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, RestoreFromUniqueVBAIdentifier(sProject), GetScriptFilesForProject(enuVBACompileProject.enuCompileLists, sProject), enuVBACompileProject.enuCompileLists, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
 
-            Case enuVBACompileProject.enuColorCharts
+            Case enuVBACompileProject.enuCompileAllColorCharts
 
                 'Compiles all Color Charts
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_COLORCHARTS) Then
@@ -790,11 +790,11 @@ Public Class CIDE
 
                     For nCount = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
-                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuColorChart, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileColorCharts, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
 
-            Case enuVBACompileProject.enuTradePlans
+            Case enuVBACompileProject.enuCompileAllTradePlans
 
                 'Compiles all Trade Plans
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TRADEPLANS) Then
@@ -802,11 +802,11 @@ Public Class CIDE
 
                     For nCount = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
-                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuTradePlan, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileTradePlans, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
 
-            Case enuVBACompileProject.enuSetups
+            Case enuVBACompileProject.enuCompileAllSetups
 
                 'Compiles all Setups
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_SETUPS) Then
@@ -814,26 +814,26 @@ Public Class CIDE
 
                     For nCount = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
-                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuSetup, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
+                        bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileSetups, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
 
 
-            Case enuVBACompileProject.enuAll
+            Case enuVBACompileProject.enuCompileAll
 
                 'Compile all dlls:
-                bCurrentSuccess = CompileDLLs(enuVBACompileProject.enuGlobal, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuProjects, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
-                                     And CompileDLLs(enuVBACompileProject.enuStrategies, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuColorCharts, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
-                                     And CompileDLLs(enuVBACompileProject.enuTradePlans, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuSetups, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
-                                     And CompileDLLs(enuVBACompileProject.enuLists, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
+                bCurrentSuccess = CompileDLLs(enuVBACompileProject.enuCompileGlobal, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuCompileAllUserDefined, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
+                                     And CompileDLLs(enuVBACompileProject.enuCompileAllStrategies, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuCompileAllColorCharts, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
+                                     And CompileDLLs(enuVBACompileProject.enuCompileAllTradePlans, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuCompileAllSetups, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) _
+                                     And CompileDLLs(enuVBACompileProject.enuCompileAllLists, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
 
 
-            Case enuVBACompileProject.enuFirstTimeUse1
+            Case enuVBACompileProject.enuCompileAllUserDefinedGlobal
 
                 'Compile global and project dlls:
-                bCurrentSuccess = CompileDLLs(enuVBACompileProject.enuGlobal, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuProjects, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
+                bCurrentSuccess = CompileDLLs(enuVBACompileProject.enuCompileGlobal, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog) And CompileDLLs(enuVBACompileProject.enuCompileAllUserDefined, "", bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
 
-            Case enuVBACompileProject.enuNone
+            Case enuVBACompileProject.enuCompileInvalid
 
                 'Do Nothing
                 Return False
@@ -997,7 +997,7 @@ Public Class CIDE
             ' referenced, so those projects must be built before any type that links to them.
             If bLinkToCustomProjects Then
                 For Each oCustomVBCompiler In mcolVBCompilers.Values
-                    If oCustomVBCompiler.Compiled AndAlso oCustomVBCompiler.CompileType = enuVBACompileProject.enuProject Then
+                    If oCustomVBCompiler.Compiled AndAlso oCustomVBCompiler.CompileType = enuVBACompileProject.enuCompileUserDefined Then
                         sReferenceLinks &= "," & System.IO.Path.GetFileName(oCustomVBCompiler.DLLPath) & ""
                         sReferenceNameSpaces &= "," & oCustomVBCompiler.NameSpaceName
                     End If
@@ -1487,7 +1487,7 @@ Public Class CIDE
             ' Subscribers are called from enuLast down to enuFirst, so enuLast subscribers run
             ' first. Within one priority they run in ascending id order, which is registration
             ' order because mcolNotify is a SortedList.
-            For nNotify = enumNotifyPriority.enuLast To enumNotifyPriority.enuFirst Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
                 For Each oScriptNotify In mcolNotify.Values
                     If oScriptNotify.VBAScriptNotifyPriority = nNotify Then
                         oScriptNotify.DelegatesUpdated(nCompileType)
@@ -1511,7 +1511,7 @@ Public Class CIDE
         Dim oNotify As IOTVBAScriptNotify
 
 
-        asPath = GetScriptFiles(enumVBAScriptType.enuProject)
+        asPath = GetScriptFiles(enumVBAScriptType.enuAny)
 
         ' With no scripts at all, no subscriber is notified.
         If asPath.Length > 0 Then
@@ -1526,7 +1526,7 @@ Public Class CIDE
 
             ' All subscribers receive VBAScriptChanged before any of them receives the final call
             ' in the second pass below.
-            For nNotify = enumNotifyPriority.enuLast To enumNotifyPriority.enuFirst Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptChanged(anScriptType, asProgID)
@@ -1534,7 +1534,7 @@ Public Class CIDE
                 Next oNotify
             Next nNotify
 
-            For nNotify = enumNotifyPriority.enuLast To enumNotifyPriority.enuFirst Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptChangedFinalCall()
@@ -1951,37 +1951,37 @@ Public Class CIDE
                     Return "\Systems"
                 Case enumVBAScriptType.enuStop
                     Return "\Stops"
-                Case enumVBAScriptType.enuNamedFormula
+                Case enumVBAScriptType.enuNamedFormulas
                     Return "\NamedFormulas"
                 Case enumVBAScriptType.enuFloatFunc
                     Return "\Strategies\" & sProject & "\Float"
-                Case enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuFilterFunc
+                Case enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuFilter
                     Return "\Strategies\" & sProject & "\Boolean"
-                Case enumVBAScriptType.enuList
+                Case enumVBAScriptType.enuTechFormula
                     Return "\Lists\" & sProject
                 Case enumVBAScriptType.enuMeasurement
                     Return "\Measurements"
-                Case enumVBAScriptType.enuFirstTimeUse
+                Case enumVBAScriptType.enuOmniPilot
                     Return "\OmniPilot"
-                Case enumVBAScriptType.enuColorChart
+                Case enumVBAScriptType.enuColorChartsFunc
                     Return VBA_COLORCHARTS & CStr(IIf(sProject = "", "", "\" & sProject))
-                Case enumVBAScriptType.enuSetup
+                Case enumVBAScriptType.enuSetupFunc
                     Return VBA_SETUPS & CStr(IIf(sProject = "", "", "\" & sProject))
-                Case enumVBAScriptType.enuTradePlan
+                Case enumVBAScriptType.enuTradePlans
                     Return VBA_TRADEPLANS & CStr(IIf(sProject = "", "", "\" & sProject))
                 Case enumVBAScriptType.enuOptionTarget
                     Return VBA_OPTIONTARGETS
-                Case enumVBAScriptType.enuFloatFilter
+                Case enumVBAScriptType.enuTradeScopeFloat
                     Return "\TradeScopes\" & sProject & "\Float"
-                Case enumVBAScriptType.enuBoolFilter
+                Case enumVBAScriptType.enuTradeScopeBool
                     Return "\TradeScopes\" & sProject & "\Boolean"
-                Case enumVBAScriptType.enuDynamicTrend
+                Case enumVBAScriptType.enuDynamicTrendFunc
                     Return VBA_DYNAMICTRENDS & CStr(IIf(sProject = "", "", "\" & sProject))
-                Case enumVBAScriptType.enuDSSSignalRanks
+                Case enumVBAScriptType.enuDSSSignalRankFunc
                     Return VBA_DSSSIGNALRANKS & CStr(IIf(sProject = "", "", "\" & sProject))
-                Case enumVBAScriptType.enuDSSMarketFilters
+                Case enumVBAScriptType.enuDSSMarketFilterFunc
                     Return VBA_DSSMARKETFILTERS & CStr(IIf(sProject = "", "", "\" & sProject))
-                Case enumVBAScriptType.enuAlerts
+                Case enumVBAScriptType.enuAlertFunc
                     Return "\Alerts\" & sProject
                 Case enumVBAScriptType.enuQuickIndicator
                     Return VBA_QUICKINDICATORS
@@ -2012,39 +2012,39 @@ Public Class CIDE
                     Return "#System"
                 Case enumVBAScriptType.enuStop
                     Return "#Stop"
-                Case enumVBAScriptType.enuNamedFormula
+                Case enumVBAScriptType.enuNamedFormulas
                     Return "#NamedFormula"
                 Case enumVBAScriptType.enuFloatFunc
                     Return "#Float"
                 Case enumVBAScriptType.enuBoolFunc
                     Return "#Boolean"
-                Case enumVBAScriptType.enuFilterFunc
+                Case enumVBAScriptType.enuFilter
                     Return "#Filter"
-                Case enumVBAScriptType.enuColorChart
+                Case enumVBAScriptType.enuColorChartsFunc
                     Return "#ColorCharts"
-                Case enumVBAScriptType.enuTradePlan
+                Case enumVBAScriptType.enuTradePlans
                     Return "#TradePlans"
-                Case enumVBAScriptType.enuSetup
+                Case enumVBAScriptType.enuSetupFunc
                     Return "#Setups"
-                Case enumVBAScriptType.enuList
+                Case enumVBAScriptType.enuTechFormula
                     Return "#TechnicalFormula"
                 Case enumVBAScriptType.enuMeasurement
                     Return "#Measurement"
-                Case enumVBAScriptType.enuFirstTimeUse
+                Case enumVBAScriptType.enuOmniPilot
                     Return "#OmniPilot"
                 Case enumVBAScriptType.enuOptionTarget
                     Return "#OptionTargets"
-                Case enumVBAScriptType.enuFloatFilter
+                Case enumVBAScriptType.enuTradeScopeFloat
                     Return "#Float"
-                Case enumVBAScriptType.enuBoolFilter
+                Case enumVBAScriptType.enuTradeScopeBool
                     Return "#Boolean"
-                Case enumVBAScriptType.enuDynamicTrend
+                Case enumVBAScriptType.enuDynamicTrendFunc
                     Return "#DynamicTrends"
-                Case enumVBAScriptType.enuDSSSignalRanks
+                Case enumVBAScriptType.enuDSSSignalRankFunc
                     Return "#Indicator"
-                Case enumVBAScriptType.enuDSSMarketFilters
+                Case enumVBAScriptType.enuDSSMarketFilterFunc
                     Return "#Indicator"
-                Case enumVBAScriptType.enuAlerts
+                Case enumVBAScriptType.enuAlertFunc
                     Return "#Boolean"
                 Case enumVBAScriptType.enuQuickIndicator
                     Return "#Indicator"
@@ -2087,7 +2087,7 @@ Public Class CIDE
 
             If StrComp(System.IO.Path.GetExtension(sPath), VBA_EXTENSION, CompareMethod.Text) <> 0 AndAlso _
                 StrComp(System.IO.Path.GetExtension(sPath), VBNET_EXTENSION, CompareMethod.Text) <> 0 Then
-                Return enumVBAScriptType.enuNotScript
+                Return enumVBAScriptType.enuInvalid
             End If
 
             sScriptDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY
@@ -2106,7 +2106,7 @@ Public Class CIDE
             For nScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuQuickIndicator
                 ' List folders would otherwise match through the project-name test, so list
                 ' scripts are typed only by their directive.
-                If nScriptType <> enumVBAScriptType.enuList Then     'Skip List scripts for this comparison.
+                If nScriptType <> enumVBAScriptType.enuTechFormula Then     'Skip List scripts for this comparison.
                     If StrComp("\" & sDirectory, GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sDirectory), CompareMethod.Text) = 0 OrElse _
     StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sTypeDirectory), CompareMethod.Text) = 0 Then
 
@@ -2119,7 +2119,7 @@ Public Class CIDE
             'TempDir is project dependant. Can't be recognized by directory.
             '=======
             If StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
-                Return enumVBAScriptType.enuNotScript
+                Return enumVBAScriptType.enuInvalid
             End If
 
             '=======
@@ -2146,7 +2146,7 @@ Public Class CIDE
             'Return default
             '=======
             Log("No VBA script type defined for: '" & sPath & "'. This file will be ignored")
-            Return enumVBAScriptType.enuNotScript
+            Return enumVBAScriptType.enuInvalid
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFilter, False)
@@ -2201,7 +2201,7 @@ Public Class CIDE
             Next nScriptType
 
             'Script not found.
-            Return enumVBAScriptType.enuNotScript
+            Return enumVBAScriptType.enuInvalid
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFilter, False)
@@ -2234,7 +2234,7 @@ Public Class CIDE
 
         Try
 
-            If nType = enumVBAScriptType.enuNotScript Then
+            If nType = enumVBAScriptType.enuInvalid Then
                 Return ""
             End If
 
@@ -2246,21 +2246,21 @@ Public Class CIDE
                 Case enumVBAScriptType.enuStop
                     Return VBASTOPID & System.IO.Path.GetFileNameWithoutExtension(sPath)
 
-                Case enumVBAScriptType.enuFilterFunc
+                Case enumVBAScriptType.enuFilter
                     Return VBAFILTERID & System.IO.Path.GetFileNameWithoutExtension(sPath)
                 Case enumVBAScriptType.enuMeasurement
                     Return VBAMEASUREMENTID & System.IO.Path.GetFileNameWithoutExtension(sPath)
-                Case enumVBAScriptType.enuNamedFormula, enumVBAScriptType.enuList, enumVBAScriptType.enuFirstTimeUse, enumVBAScriptType.enuTradePlan, enumVBAScriptType.enuSetup, enumVBAScriptType.enuAlerts
+                Case enumVBAScriptType.enuNamedFormulas, enumVBAScriptType.enuTechFormula, enumVBAScriptType.enuOmniPilot, enumVBAScriptType.enuTradePlans, enumVBAScriptType.enuSetupFunc, enumVBAScriptType.enuAlertFunc
                     Return ""
-                Case enumVBAScriptType.enuFloatFunc, enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuFloatFilter, enumVBAScriptType.enuBoolFilter, enumVBAScriptType.enuOptionTarget, enumVBAScriptType.enuColorChart, enumVBAScriptType.enuDynamicTrend, enumVBAScriptType.enuDSSSignalRanks, enumVBAScriptType.enuDSSMarketFilters
+                Case enumVBAScriptType.enuFloatFunc, enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuTradeScopeFloat, enumVBAScriptType.enuTradeScopeBool, enumVBAScriptType.enuOptionTarget, enumVBAScriptType.enuColorChartsFunc, enumVBAScriptType.enuDynamicTrendFunc, enumVBAScriptType.enuDSSSignalRankFunc, enumVBAScriptType.enuDSSMarketFilterFunc
                     'Functions not addressable by progid, but addressable by name.
                     Return ""
                 Case enumVBAScriptType.enuQuickIndicator
                     Return VBAQUICKINDICATORID & System.IO.Path.GetFileNameWithoutExtension(sPath)
-                Case enumVBAScriptType.enuNotScript
+                Case enumVBAScriptType.enuInvalid
                     'Not a script
                     Return ""
-                Case enumVBAScriptType.enuProject
+                Case enumVBAScriptType.enuAny
                     Return ""
                 Case Else
                     Return ""
@@ -2291,7 +2291,7 @@ Public Class CIDE
 
             ' All .txt and .vb files directly inside each folder under VBA except Temp, followed
             ' by the files of every list and every strategy project.
-            If nType = enumVBAScriptType.enuProject Then
+            If nType = enumVBAScriptType.enuAny Then
                 ReDim asReturn(-1)
                 If Not IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY) Then
                     Return asReturn
@@ -2310,12 +2310,12 @@ Public Class CIDE
                 Next nCount
 
 
-                asTemp = GetScriptFilesForProject(enuVBACompileProject.enuLists, "")
+                asTemp = GetScriptFilesForProject(enuVBACompileProject.enuCompileAllLists, "")
                 ReDim Preserve asReturn(nIndex + asTemp.Length - 1)
                 Array.Copy(asTemp, 0, asReturn, nIndex, asTemp.Length)
                 nIndex += asTemp.Length
 
-                asTemp = GetScriptFilesForProject(enuVBACompileProject.enuStrategies, "")
+                asTemp = GetScriptFilesForProject(enuVBACompileProject.enuCompileAllStrategies, "")
                 ReDim Preserve asReturn(nIndex + asTemp.Length - 1)
                 Array.Copy(asTemp, 0, asReturn, nIndex, asTemp.Length)
                 nIndex += asTemp.Length
@@ -2324,7 +2324,7 @@ Public Class CIDE
 
                 Return asReturn
             Else
-                Return GetScriptFilesForSpecificType(nType, (nType = enumVBAScriptType.enuFirstTimeUse))
+                Return GetScriptFilesForSpecificType(nType, (nType = enumVBAScriptType.enuOmniPilot))
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
@@ -2355,7 +2355,7 @@ Public Class CIDE
         ReDim Preserve asReturn(asReturn.Length + asTemp.Length - 1)
         asTemp.CopyTo(asReturn, asReturn.Length - asTemp.Length)
 
-        asTemp = GetScriptFilesForSpecificType(enumVBAScriptType.enuNamedFormula, True)
+        asTemp = GetScriptFilesForSpecificType(enumVBAScriptType.enuNamedFormulas, True)
         ReDim Preserve asReturn(asReturn.Length + asTemp.Length - 1)
         asTemp.CopyTo(asReturn, asReturn.Length - asTemp.Length)
 
@@ -2384,10 +2384,10 @@ Public Class CIDE
         Dim nCount2 As Integer
         Dim nIndex As Integer
 
-        If nScriptType = enumVBAScriptType.enuProject Or nScriptType = enumVBAScriptType.enuBoolFunc Or nScriptType = enumVBAScriptType.enuFloatFunc Or _
-           nScriptType = enumVBAScriptType.enuList Or nScriptType = enumVBAScriptType.enuColorChart Or nScriptType = enumVBAScriptType.enuTradePlan Or _
-           nScriptType = enumVBAScriptType.enuSetup Or nScriptType = enumVBAScriptType.enuDynamicTrend Or nScriptType = enumVBAScriptType.enuDSSSignalRanks Or _
-           nScriptType = enumVBAScriptType.enuDSSMarketFilters Then Return Nothing
+        If nScriptType = enumVBAScriptType.enuAny Or nScriptType = enumVBAScriptType.enuBoolFunc Or nScriptType = enumVBAScriptType.enuFloatFunc Or _
+           nScriptType = enumVBAScriptType.enuTechFormula Or nScriptType = enumVBAScriptType.enuColorChartsFunc Or nScriptType = enumVBAScriptType.enuTradePlans Or _
+           nScriptType = enumVBAScriptType.enuSetupFunc Or nScriptType = enumVBAScriptType.enuDynamicTrendFunc Or nScriptType = enumVBAScriptType.enuDSSSignalRankFunc Or _
+           nScriptType = enumVBAScriptType.enuDSSMarketFilterFunc Then Return Nothing
 
         If System.IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY) Then
             asScriptDirectory = System.IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY)
@@ -2463,19 +2463,19 @@ Public Class CIDE
 
             Dim asBoolFunc(-1), asFloatFunc(-1) As String
 
-            If nCompileType = enuVBACompileProject.enuAll Then
+            If nCompileType = enuVBACompileProject.enuCompileAll Then
                 Return asPaths
 
 
-            ElseIf nCompileType = enuVBACompileProject.enuGlobal Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileGlobal Then
                 asPaths = GetScriptFilesGlobal()
                 Return asPaths
 
-            ElseIf nCompileType = enuVBACompileProject.enuFirstTimeUse Then
-                asPaths = GetScriptFilesForSpecificType(enumVBAScriptType.enuFirstTimeUse, True)
+            ElseIf nCompileType = enuVBACompileProject.enuCompileOuterloop Then
+                asPaths = GetScriptFilesForSpecificType(enumVBAScriptType.enuOmniPilot, True)
                 Return asPaths
 
-            ElseIf nCompileType = enuVBACompileProject.enuLists Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileAllLists Then
 
                 'Set up a project for each list under Lists.
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS) Then
@@ -2483,14 +2483,14 @@ Public Class CIDE
                     asProjectDirectory = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS)
 
                     For nCount = 0 To asProjectDirectory.Length - 1
-                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuList, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
+                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileLists, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
                         ReDim Preserve asPaths(asPaths.Length + asFloatFunc.Length - 1)
                         Array.Copy(asFloatFunc, 0, asPaths, asPaths.Length - asFloatFunc.Length, asFloatFunc.Length)
                     Next nCount
 
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuList Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileLists Then
 
                 'There should be exactly one directory for each list
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS & "\" & sProject
@@ -2499,7 +2499,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuColorChart Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileColorCharts Then
 
                 'There should be exactly one directory for each color chart
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_COLORCHARTS & "\" & sProject
@@ -2508,7 +2508,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuTradePlan Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileTradePlans Then
 
                 'There should be exactly one directory for each trade plan
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TRADEPLANS & "\" & sProject
@@ -2517,7 +2517,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuSetup Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileSetups Then
 
                 'There should be exactly one directory for each setup
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_SETUPS & "\" & sProject
@@ -2526,7 +2526,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuDynamicTrend Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileDynamicTrends Then
 
                 'There should be exactly one directory for each dynamic trend
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_DYNAMICTRENDS & "\" & sProject
@@ -2535,7 +2535,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuDSSSignalRank Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileDSSSignalRanks Then
 
                 'There should be exactly one directory for each signal rank
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_DSSSIGNALRANKS & "\" & sProject
@@ -2544,7 +2544,7 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuDSSMarketFilter Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileDSSMarketFilters Then
 
                 'There should be exactly one directory for each market filter
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_DSSMARKETFILTERS & "\" & sProject
@@ -2553,14 +2553,14 @@ Public Class CIDE
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuOptionTarget Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileOptionTargets Then
 
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_OPTIONTARGETS
                 If IO.Directory.Exists(sDirectory) Then
                     Return GetScriptFiles(sDirectory, False)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuFilterScript Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileTradeScopes Then
 
                 Dim nFloatFuncCount As Integer
 
@@ -2574,7 +2574,7 @@ Public Class CIDE
 
                 Return asBoolFunc
 
-            ElseIf nCompileType = enuVBACompileProject.enuProject Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileUserDefined Then
 
                 'There should be exactly one directory for each project
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & "\" & sProject
@@ -2584,18 +2584,18 @@ Public Class CIDE
                 End If
 
                 'Check for Alerts
-            ElseIf nCompileType = enuVBACompileProject.enuAlert Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileAlerts Then
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_ALERTS & "\" & sProject
                 If IO.Directory.Exists(sDirectory) Then
                     Return GetScriptFiles(sDirectory, True)
                 End If
-            ElseIf nCompileType = enuVBACompileProject.enuQuickIndicator Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileQuickIndicators Then
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_QUICKINDICATORS & "\" & sProject
                 If IO.Directory.Exists(sDirectory) Then
                     Return GetScriptFiles(sDirectory, True)
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuStrategies Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileAllStrategies Then
 
                 'Set up a project for each strategy under Strategies.        
                 If IO.Directory.Exists(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES) Then
@@ -2603,13 +2603,13 @@ Public Class CIDE
                     asProjectDirectory = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES)
 
                     For nCount = 0 To asProjectDirectory.Length - 1
-                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuStrategy, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
+                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
                         ReDim Preserve asPaths(asPaths.Length + asFloatFunc.Length - 1)
                         Array.Copy(asFloatFunc, 0, asPaths, asPaths.Length - asFloatFunc.Length, asFloatFunc.Length)
                     Next nCount
                 End If
 
-            ElseIf nCompileType = enuVBACompileProject.enuStrategy Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileStrategies Then
 
                 'There should be two directories for each strategy:  one for floating point functions and one for boolean functions.
                 sDirectory = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES & "\" & sProject
@@ -2623,12 +2623,12 @@ Public Class CIDE
 
                 Return asBoolFunc
 
-            ElseIf nCompileType = enuVBACompileProject.enuAll Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileAll Then
 
                 'Do Nothing
                 Return asPaths
 
-            ElseIf nCompileType = enuVBACompileProject.enuNone Then
+            ElseIf nCompileType = enuVBACompileProject.enuCompileInvalid Then
 
                 'Do Nothing
                 Return asPaths
@@ -2970,7 +2970,7 @@ Public Class CIDE
 
         ' Lists, named formulas and measurements are parsed with bQuery False; every other type
         ' with True.
-        bQuery = (nScriptType <> enumVBAScriptType.enuList) And (nScriptType <> enumVBAScriptType.enuNamedFormula) And (nScriptType <> enumVBAScriptType.enuMeasurement)
+        bQuery = (nScriptType <> enumVBAScriptType.enuTechFormula) And (nScriptType <> enumVBAScriptType.enuNamedFormulas) And (nScriptType <> enumVBAScriptType.enuMeasurement)
 
         If GetProcInfo(nScriptType, sPath, sScriptType, sDecl, sParamID, oReturnType, sError, sPlotVBA) = False Then
             Return Nothing
@@ -2981,7 +2981,7 @@ Public Class CIDE
             sStartRec = "Signal.EntryRecord - 1"
             sEndRec = "Signal.ExitRecord + 1 - 1"
         Else
-            If nScriptType = enumVBAScriptType.enuSetup OrElse nScriptType = enumVBAScriptType.enuDynamicTrend OrElse nScriptType = enumVBAScriptType.enuList OrElse nScriptType = enumVBAScriptType.enuDSSSignalRanks OrElse nScriptType = enumVBAScriptType.enuDSSMarketFilters OrElse nScriptType = enumVBAScriptType.enuBoolFunc Then
+            If nScriptType = enumVBAScriptType.enuSetupFunc OrElse nScriptType = enumVBAScriptType.enuDynamicTrendFunc OrElse nScriptType = enumVBAScriptType.enuTechFormula OrElse nScriptType = enumVBAScriptType.enuDSSSignalRankFunc OrElse nScriptType = enumVBAScriptType.enuDSSMarketFilterFunc OrElse nScriptType = enumVBAScriptType.enuBoolFunc Then
                 sStartRec = "StartRec"
                 sEndRec = "EndRec"
             ElseIf nScriptType = enumVBAScriptType.enuFloatFunc Then
@@ -3036,42 +3036,42 @@ Public Class CIDE
                 Case enumVBAScriptType.enuSystem
                     CVBASystem.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuFilterFunc
+                Case enumVBAScriptType.enuBoolFunc, enumVBAScriptType.enuFilter
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
                 Case enumVBAScriptType.enuFloatFunc
                     CVBAFuncFloat.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuColorChart
+                Case enumVBAScriptType.enuColorChartsFunc
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuTradePlan
+                Case enumVBAScriptType.enuTradePlans
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuSetup
+                Case enumVBAScriptType.enuSetupFunc
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuDynamicTrend
+                Case enumVBAScriptType.enuDynamicTrendFunc
                     CVBAFuncFloat.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuDSSSignalRanks
+                Case enumVBAScriptType.enuDSSSignalRankFunc
                     CVBAIndicator.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuDSSMarketFilters
+                Case enumVBAScriptType.enuDSSMarketFilterFunc
                     CVBAIndicator.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
                 Case enumVBAScriptType.enuOptionTarget
                     CVBAFuncFloat.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuFloatFilter
+                Case enumVBAScriptType.enuTradeScopeFloat
                     CVBAFuncFloat.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuBoolFilter
+                Case enumVBAScriptType.enuTradeScopeBool
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
 
-                Case enumVBAScriptType.enuList
+                Case enumVBAScriptType.enuTechFormula
                     CVBATechnicalFormula.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType)
 
-                Case enumVBAScriptType.enuAlerts
+                Case enumVBAScriptType.enuAlertFunc
                     CVBAFuncBool.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
                 Case enumVBAScriptType.enuQuickIndicator
                     CVBAIndicator.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType, sPlotFlag)
@@ -3079,18 +3079,18 @@ Public Class CIDE
                 Case enumVBAScriptType.enuMeasurement
                     CVBAMeasurement.GetProcInfo(sFileName, sProcDeclaration, sParamID, oReturnType)
 
-                Case enumVBAScriptType.enuNamedFormula
+                Case enumVBAScriptType.enuNamedFormulas
                     ' Example: file "Trend" gives "Public Function Trend() As Boolean()".
                     sProcDeclaration = "Public Function _NamedFormula() As Boolean()".Replace("_NamedFormula", sFileName)
                     sParamID = ""
                     oReturnType = GetType(Boolean())
 
 
-                Case enumVBAScriptType.enuNotScript
+                Case enumVBAScriptType.enuInvalid
                     sError = "Line 1, " + TL("Script type needs to be defined (e.g. #Indicator, #System, etc).") + vbCrLf
                     Return False
 
-                Case enumVBAScriptType.enuFirstTimeUse
+                Case enumVBAScriptType.enuOmniPilot
                     sError = "Line 1, " + TL("ParseScript: Script Type not implemented! (OmniPilot)") + vbCrLf
                     Return False
 
@@ -3216,7 +3216,7 @@ Public Class CIDE
                 sScriptID = GetVBAProgID(sFileName, nType)
                 If sScriptID = String.Empty Then Return False
 
-                For nNotify = enumNotifyPriority.enuLast To enumNotifyPriority.enuFirst Step -1
+                For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
                     For Each oNotify In mcolNotify.Values
                         If oNotify.VBAScriptNotifyPriority = nNotify Then
                             oNotify.VBAScriptDeleted(nType, sScriptID)

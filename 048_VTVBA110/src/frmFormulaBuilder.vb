@@ -253,13 +253,13 @@ Partial Public Class frmFormulaBuilder
                 ' Pre-market and post-market are tested first. Any other state, including none
                 ' checked, reports RTH.
                 If optPreMarket.Checked Then
-                    TradingSession = enuTradingSession.PreMarket
+                    TradingSession = enuTradingSession.enuPreMarket
                     Exit Property
                 ElseIf optPostMarket.Checked Then
-                    TradingSession = enuTradingSession.PostMarket
+                    TradingSession = enuTradingSession.enuPostMarket
                     Exit Property
                 Else
-                    TradingSession = enuTradingSession.RTH
+                    TradingSession = enuTradingSession.enuRTH
                 End If
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -315,9 +315,9 @@ Partial Public Class frmFormulaBuilder
             ' PostMarket. For any other value all three are cleared, and TradingSession then
             ' reports RTH. Setting them also runs the CheckedChanged handlers, which decide
             ' whether chkCurrentSessionOnly is enabled.
-            optRTH.Checked = (nMarketSession = enuTradingSession.RTH)
-            optPreMarket.Checked = (nMarketSession = enuTradingSession.PreMarket)
-            optPostMarket.Checked = (nMarketSession = enuTradingSession.PostMarket)
+            optRTH.Checked = (nMarketSession = enuTradingSession.enuRTH)
+            optPreMarket.Checked = (nMarketSession = enuTradingSession.enuPreMarket)
+            optPostMarket.Checked = (nMarketSession = enuTradingSession.enuPostMarket)
 
             ' This passes whether a list was given, but the chained Initialize recomputes
             ' ShowTimeframes from moTimeframes anyway.

@@ -322,7 +322,7 @@ Public Class frmIDE
 
         Try
             SaveCode(False)
-            CreateNewFile(enumVBAScriptType.Indicator)
+            CreateNewFile(enumVBAScriptType.enuIndicator)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
@@ -334,7 +334,7 @@ Public Class frmIDE
 
         Try
             SaveCode(False)
-            CreateNewFile(enumVBAScriptType.System)
+            CreateNewFile(enumVBAScriptType.enuSystem)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
@@ -346,7 +346,7 @@ Public Class frmIDE
 
         Try
             SaveCode(False)
-            CreateNewFile(enumVBAScriptType.Stop)
+            CreateNewFile(enumVBAScriptType.enuStop)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
@@ -358,7 +358,7 @@ Public Class frmIDE
 
         Try
             SaveCode(False)
-            CreateNewFile(enumVBAScriptType.Measurement)
+            CreateNewFile(enumVBAScriptType.enuMeasurement)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
@@ -671,9 +671,9 @@ Public Class frmIDE
             SaveCode(False)
             ' Selecting a global directory compiles all projects instead of one.
             If CIDE.IsGlobalDirectory((AppPath & "\VBA\" & sProject)) Then
-                RaiseEvent Compile(Me, enuVBACompileProject.CompileAllProjects, "", True)
+                RaiseEvent Compile(Me, enuVBACompileProject.enuCompileAllUserDefinedGlobal, "", True)
             Else
-                RaiseEvent Compile(Me, enuVBACompileProject.CompileProject, sProject, True)
+                RaiseEvent Compile(Me, enuVBACompileProject.enuCompileUserDefined, sProject, True)
             End If
             goMouse.Done()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
@@ -777,17 +777,17 @@ Public Class frmIDE
             If File.Exists(sPath & oNode.Parent.Text & "\" & oNode.Text) Then
                 sFile = sPath & oNode.Parent.Text & "\" & oNode.Text
                 LoadCode(sFile)
-            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Formula, oNode.Parent.Text) & "\" & oNode.Text) Then
-                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Formula, oNode.Parent.Text) & "\" & oNode.Text
+            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuBoolFunc, oNode.Parent.Text) & "\" & oNode.Text) Then
+                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuBoolFunc, oNode.Parent.Text) & "\" & oNode.Text
                 LoadCode(sFile)
                 moTextEditorControl.Enabled = False
                 msSelectedNode = oNode.Text
-            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Strategy, oNode.Parent.Text) & "\" & oNode.Text) Then
-                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Strategy, oNode.Parent.Text) & "\" & oNode.Text
+            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuFloatFunc, oNode.Parent.Text) & "\" & oNode.Text) Then
+                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuFloatFunc, oNode.Parent.Text) & "\" & oNode.Text
                 LoadCode(sFile)
                 moTextEditorControl.Enabled = False
-            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Watchlist, oNode.Parent.Text) & "\" & oNode.Text) Then
-                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.Watchlist, oNode.Parent.Text) & "\" & oNode.Text
+            ElseIf File.Exists(sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuTechFormula, oNode.Parent.Text) & "\" & oNode.Text) Then
+                sFile = sPath & CIDE.GetScriptDirectory(enumVBAScriptType.enuTechFormula, oNode.Parent.Text) & "\" & oNode.Text
                 LoadCode(sFile)
                 moTextEditorControl.Enabled = False
             Else
@@ -927,12 +927,12 @@ Public Class frmIDE
         TreeView1.Nodes.Clear()
         ' GetScriptDirectory returns a leading backslash, e.g. "\X" becomes "X". The Measurement
         ' folder is always listed; the other three only for bAuthorizedPro.
-        TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.Measurement, "").Substring(1)) ' Strip the "\"
+        TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuMeasurement, "").Substring(1)) ' Strip the "\"
 
         If bAuthorizedPro Then
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.Indicator, "").Substring(1)) ' Strip the "\"
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.System, "").Substring(1)) ' Strip the "\"
-            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.Stop, "").Substring(1)) ' Strip the "\"
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuIndicator, "").Substring(1)) ' Strip the "\"
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuSystem, "").Substring(1)) ' Strip the "\"
+            TreeView1.Nodes.Add(CIDE.GetScriptDirectory(enumVBAScriptType.enuStop, "").Substring(1)) ' Strip the "\"
         End If
 
         'Populate user custom subdirectories (if any)
@@ -942,7 +942,7 @@ Public Class frmIDE
             bSkip = False
             ' Walks every script type from Indicator to Script, which relies on those enum values
             ' being contiguous.
-            For nScriptType = enumVBAScriptType.Indicator To enumVBAScriptType.Script
+            For nScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuEndEnum
                 ' A folder is hidden if it is a script-type folder, the Temp folder, or an
                 ' ancestor of a script-type folder. StartsWith is case-sensitive, unlike the
                 ' StrComp tests.
@@ -1163,7 +1163,7 @@ Public Class frmIDE
         ' Outside debug mode, a file whose folder has no root node is not shown.
         If gbDebug Then
             nScriptType = CIDE.DetermineScriptType(sPath)
-            If nScriptType = enumVBAScriptType.Watchlist Then
+            If nScriptType = enumVBAScriptType.enuTechFormula Then
                 ' In debug mode watchlists are grouped under "Lists", and formulas and strategies
                 ' under "Strategies".
                 oNode = FindNode(TreeView1.Nodes, "Lists")
@@ -1171,7 +1171,7 @@ Public Class frmIDE
                     oNode = TreeView1.Nodes.Add("Lists")
                 End If
                 oNode = oNode.Nodes.Add(sDirectory)
-            ElseIf nScriptType = enumVBAScriptType.Formula Or nScriptType = enumVBAScriptType.Strategy Then
+            ElseIf nScriptType = enumVBAScriptType.enuBoolFunc Or nScriptType = enumVBAScriptType.enuFloatFunc Then
                 nnn = FindNode(TreeView1.Nodes, "Strategies")
                 If nnn Is Nothing Then
                     nnn = TreeView1.Nodes.Add("Strategies")
@@ -1341,7 +1341,7 @@ Public Class frmIDE
         ' Without bForce, Compile is raised only if something was saved since the last compile or
         ' the file list changed. mbDirty is cleared so repeated closes do not recompile.
         If mbDirty Or bForce Then
-            RaiseEvent Compile(Me, enuVBACompileProject.CurrentProject, "", bForce)
+            RaiseEvent Compile(Me, enuVBACompileProject.enuCompileAllUserDefinedGlobal, "", bForce)
             mbDirty = False
         End If
 
@@ -1476,13 +1476,13 @@ Public Class frmIDE
 
         ' Only a Measurement script in the Measurement folder starts blank. Every other new file
         ' starts with its script directive and two blank lines.
-        If nScriptType <> enumVBAScriptType.Measurement OrElse StrComp(sRelativePath, CIDE.GetScriptDirectory(enumVBAScriptType.Measurement, ""), CompareMethod.Text) <> 0 Then
+        If nScriptType <> enumVBAScriptType.enuMeasurement OrElse StrComp(sRelativePath, CIDE.GetScriptDirectory(enumVBAScriptType.enuMeasurement, ""), CompareMethod.Text) <> 0 Then
             moTextEditorControl.Text = CIDE.GetScriptDirective(nScriptType) & vbNewLine & vbNewLine
         Else
             moTextEditorControl.Text = ""
         End If
 
-        If nScriptType = enumVBAScriptType.Indicator Then
+        If nScriptType = enumVBAScriptType.enuIndicator Then
             moTextEditorControl.Text &= "Return 0     ' Return the value calculated by the indicator" & vbCrLf
         End If
 

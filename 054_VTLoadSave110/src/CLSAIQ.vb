@@ -119,7 +119,7 @@ Public Class CLSAIQ
     End Get
   End Property
 
-  Private ReadOnly Property INSLoadSave_PathRequired(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements INSLoadSave.PathRequired
+  Private ReadOnly Property INSLoadSave_PathRequired(ByVal nSymbolType As enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements INSLoadSave.IsInstalled
     Get
       ' Asking whether a path is required also starts the SDK, and the answer is whether it is
       ' available.
@@ -128,7 +128,7 @@ Public Class CLSAIQ
     End Get
   End Property
 
-  Private ReadOnly Property INSLoadSave_Path(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.Path
+  Private ReadOnly Property INSLoadSave_Path(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.FullPath
     Get
       ' The "path" is always the vendor name, since this source is not directory based.
       INSLoadSave_Path = INSLoadSave_VendorName
@@ -198,11 +198,11 @@ Public Class CLSAIQ
 
       'Symbol
       asCaption(0) = "Symbol"
-      anType(0) = enuFieldType.nftSTRING
+      anType(0) = enuFieldType.enuFieldTypeString
 
       'Name
       asCaption(1) = "Name"
-      anType(1) = enuFieldType.nftSTRING
+      anType(1) = enuFieldType.enuFieldTypeString
 
       For lNumFound = 0 To lNumSymbols - 1
         'Symbol
@@ -232,7 +232,7 @@ Public Class CLSAIQ
 
 
       ' Only the name comes from the SDK; type, exchange, dates and prices are fixed values.
-      tSymbolInfo.nSymbolType = enuSymbolType.nstSTOCK
+      tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeStock
       tSymbolInfo.sExchange = "N/A"
       tSymbolInfo.dStartDate = #1/1/1970#
       tSymbolInfo.dEndDate = #1/1/1970#
@@ -253,7 +253,7 @@ Public Class CLSAIQ
     ' Without a translation helper (before Initialize or after Terminate), the symbol is returned
     ' unchanged.
     If Not moTranslation Is Nothing Then
-      If nSymbolType = enuSymbolType.nstINDEX Then
+      If nSymbolType = enuSymbolType.enuSymbolTypeIndex Then
         'INDEX symbols are stored in the database with a stand alone function (country, exchange are not used)
         INSLoadSave_VendorSymbol = moTranslation.VendorSymbol(VENDORID, VENDORIDNAME, sOTSymbol, sCountry, sExchange, nSymbolType)
       Else
@@ -272,7 +272,7 @@ Public Class CLSAIQ
       If Not Initialize() Then Exit Function
       If Not mbAiqAvailable Then Exit Function
       'INTRADAY none supported
-      If nPeriodicity = enuPeriodicity.nptINTRADAY Then Exit Function
+      If nPeriodicity = enuPeriodicity.enuPeriodMinutes Then Exit Function
 
       Dim bFound As Boolean
 

@@ -419,9 +419,9 @@ Public Class CLSCSI
             ReDim asCaption(nNumFields - 1)
             ReDim anType(nNumFields - 1)
             ReDim avInfo(lNumSymbols - 1, nNumFields - 1)
-            asCaption(0) = "Symbol" : anType(0) = ZenveLor.enuFieldType.sType
-            asCaption(1) = "Name" : anType(1) = ZenveLor.enuFieldType.sType
-            asCaption(2) = "End" : anType(2) = ZenveLor.enuFieldType.dType
+            asCaption(0) = "Symbol" : anType(0) = ZenveLor.enuFieldType.enuFieldTypeString
+            asCaption(1) = "Name" : anType(1) = ZenveLor.enuFieldType.enuFieldTypeString
+            asCaption(2) = "End" : anType(2) = ZenveLor.enuFieldType.enuFieldTypeDate
             For nIndex = 0 To mtSymbols.Length - 1
 
                 ' Rows are packed by nCount over live records only, so the row count matches
@@ -474,7 +474,7 @@ Public Class CLSCSI
         Dim sMsg As String = String.Empty
         Try
             ' Intraday requests return 0 bars without touching the directory cache.
-            If nPeriodicity = ZenveLor.enuPeriodicity.Intraday Then
+            If nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 LoadData = 0
                 Exit Function
             End If

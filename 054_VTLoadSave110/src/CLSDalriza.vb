@@ -24,7 +24,7 @@ Const CLASS_NAME = "CLSDalriza.INSLoadSave_Initialize"
 
 End Sub
 
-Public Function Initialize(ByVal nProfileMode As enuProfileMode) As Boolean Implements ZenveLor.INSLoadSave.Initialize
+Public Function Initialize(ByVal nProfileMode As enuProfileMode) As Boolean
     Const CLASS_NAME = "CLSDalriza.INSLoadSave_Initialize"
 
     Dim sSymDataDBPath As String
@@ -36,7 +36,7 @@ Public Function Initialize(ByVal nProfileMode As enuProfileMode) As Boolean Impl
 
         Try
             ' The profile mode picks the database file name; the folder is always gsPath.
-            sMsg = IIf(nProfileMode = enuProfileMode.PM_TEST, SYMDATAMDB_TEST, IIf(nProfileMode = enuProfileMode.PM_EOD, SYMDATAMDB_EOD, SYMDATAMDB))
+            sMsg = IIf(nProfileMode = enuProfileMode.enuTest, SYMDATAMDB_TEST, IIf(nProfileMode = enuProfileMode.enuEOD, SYMDATAMDB_EOD, SYMDATAMDB))
             If mbInitialized Then
                 ' A repeat call with the same file name, compared case-insensitively, returns at
                 ' once. A different name closes the open database first.
@@ -170,7 +170,7 @@ Private ReadOnly Property INSLoadSave_DirectoryBased() As Boolean Implements Zen
 End Property
 
 Private ReadOnly Property INSLoadSave_FuzzyPath(ByVal nSymbolType As enuSymbolType, _
-        ByVal bFuzzyAnswer As Boolean) As Boolean Implements ZenveLor.INSLoadSave.FuzzyPath
+        ByVal bFuzzyAnswer As Boolean) As Boolean Implements ZenveLor.INSLoadSave.IsInstalled
     Get
         Const CLASS_NAME = "CLSDalriza.INSLoadSave_FuzzyPath"
 
@@ -185,7 +185,7 @@ Private ReadOnly Property INSLoadSave_DefaultPath(ByVal sSymbol As String, _
                                             ByVal sPath As String, _
                                             ByVal nPeriodicity As enuPeriodicity, _
                                             ByVal nCompression As Short) As String _
-                                            Implements ZenveLor.INSLoadSave.DefaultPath
+                                            Implements ZenveLor.INSLoadSave.FullPath
     Get
         Const CLASS_NAME = "CLSDalriza.INSLoadSave_DefaultPath"
 
@@ -358,7 +358,7 @@ Const CLASS_NAME = "CLSDalriza.INSLoadSave_LoadData"
                     ' bar is trimmed. The row then carries the system time zone that this check
                     ' compares against.
                     For i As Integer = 0 To lNumRec - 1
-                        adDate(i) = goTZMgr.ConvertDate(adDate(i), .Fields("TimeZone").Value, enuNSTimeZone.NSTZ_LOCAL, True)
+                        adDate(i) = goTZMgr.ConvertDate(adDate(i), .Fields("TimeZone").Value, enuNSTimeZone.enuTZSystem, True)
                     Next
                     INSLoadSave_SaveData(sSymbol, sCountry, sExchange, nSymbolType, sSymbol, sPath, nProfileMode, nPeriodicity, nCompression, _
                         False, lNumRec, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, lNumRec, dStartDateRequested)
@@ -1014,7 +1014,7 @@ End Sub
 
 Private Sub ConvertDatabaseVersion1to2(ByVal db As ADODB.Connection)
     Dim strSQL As String
-    strSQL = "DELETE FROM SymbolData WHERE Periodicity <> " & Format(enuPeriodicity.NPD_DAILY, "")
+    strSQL = "DELETE FROM SymbolData WHERE Periodicity <> " & Format(enuPeriodicity.enuPeriodDaily, "")
     db.Execute(strSQL)
 End Sub
 
@@ -1022,7 +1022,7 @@ Private Sub ConvertDatabaseVersion2to3(ByVal db As ADODB.Connection)
     Dim strSQL As String
 
     If FieldExists(db, "SymbolData", "TimeZone") = False Then
-        AddField(db, "SymbolData", "TimeZone", ADODB.DataTypeEnum.adInteger, False, False, enuNSTimeZone.NSTZ_LOCAL, "Timezone the data was saved")
+        AddField(db, "SymbolData", "TimeZone", ADODB.DataTypeEnum.adInteger, False, False, enuNSTimeZone.enuTZSystem, "Timezone the data was saved")
     End If
 
     'Set it equal to the setting for the system TimeZone

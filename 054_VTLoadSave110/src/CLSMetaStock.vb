@@ -676,7 +676,7 @@ Public Class CLSMetaStock
     Private ReadOnly Property INSLoadSave_Supports(ByVal nSymbolType As enuSymbolType, _
                                            ByVal bFuzzyAnswer As Boolean) _
                                            As Boolean _
-        Implements ZenveLor.INSLoadSave.Supports
+        Implements ZenveLor.INSLoadSave.IsInstalled
         Get
             ' NOTE: Returns True for every option.
             INSLoadSave_Supports = True
@@ -692,7 +692,7 @@ Public Class CLSMetaStock
                                        ByVal nPeriodicity As enuPeriodicity, _
                                        ByVal nCompression As Short) _
                                        As String _
-        Implements ZenveLor.INSLoadSave.Path
+        Implements ZenveLor.INSLoadSave.FullPath
         ' PURPOSE: Returns symbol path by removing extra part (if any)
         '    from path specified. For MetaStock, the sPath is such that:
         '       D:\COM - the data is in D:\COM\MASTER file
@@ -724,17 +724,16 @@ Public Class CLSMetaStock
         End Get
 
     End Property
-    Private ReadOnly Property INSLoadSave_ValidPath(ByVal sPath As String) As Boolean _
+    Private Function INSLoadSave_ValidPath(ByVal sPath As String) As Boolean _
     Implements ZenveLor.INSLoadSave.ValidPath
         ' PURPOSE: From user-selected route, determine if MS data exists
-        Get
             Try
                 If Not Directory.Exists(sPath) Then
                     INSLoadSave_ValidPath = False
-                    Exit Property
+                    Exit Function
                 Else
                     If (SafeGetAttr(sPath) And FileAttribute.Directory) <> FileAttribute.Directory Then
-                        Exit Property
+                        Exit Function
                     End If
                     INSLoadSave_ValidPath = (Len(Dir(sPath & "\master", FileAttribute.Normal)) > 0) Or (Len(Dir(sPath & "\xmaster", FileAttribute.Normal)) > 0)
                 End If
@@ -742,8 +741,7 @@ Public Class CLSMetaStock
                 modOTError.Log("INSLoadSave_ValidPath: '" & sPath & "'")
                 LogError(eX, Err.Number, Err.Description, True)
             End Try
-        End Get
-    End Property
+    End Function
     Private Sub INSLoadSave_GetCountries(ByRef nNumCountries As Short, _
                                  ByRef asCountries() As String) _
         Implements ZenveLor.INSLoadSave.GetCountries
@@ -768,7 +766,7 @@ Public Class CLSMetaStock
                           ByRef nNumFields As Short, _
                           ByRef asCaption() As String, _
                           ByRef anType() As ZenveLor.enuFieldType, _
-                          ByRef avInfo(,) As Object)
+                          ByRef avInfo(,) As Object) Implements ZenveLor.INSLoadSave.GetSymbols
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -784,13 +782,13 @@ Public Class CLSMetaStock
                 ReDim avInfo(0 To lNumSymbols - 1, 0 To nNumFields - 1)
 
                 asCaption(0) = "Symbol"
-                anType(0) = ZenveLor.enuFieldType.TYPE_STRING
+                anType(0) = ZenveLor.enuFieldType.enuFieldTypeString
                 asCaption(1) = "Name"
-                anType(1) = ZenveLor.enuFieldType.TYPE_STRING
+                anType(1) = ZenveLor.enuFieldType.enuFieldTypeString
                 asCaption(2) = "Start"
-                anType(2) = ZenveLor.enuFieldType.TYPE_DATE
+                anType(2) = ZenveLor.enuFieldType.enuFieldTypeDate
                 asCaption(3) = "End"
-                anType(3) = ZenveLor.enuFieldType.TYPE_DATE
+                anType(3) = ZenveLor.enuFieldType.enuFieldTypeDate
 
                 Dim n As Integer
                 For n = 0 To mtHeader.nNumSymbols - 1
@@ -889,7 +887,7 @@ Public Class CLSMetaStock
         Dim bXMaster As Boolean
         Dim nIndex As Short
 
-        If (nPeriodicity = enuPeriodicity.INTRADAILY) Then
+        If (nPeriodicity = enuPeriodicity.enuPeriodMinutes) Then
             Return 0
         End If
 
@@ -952,7 +950,7 @@ Public Class CLSMetaStock
         Dim nIndex As Integer ' File num in master
         Dim bXMaster As Boolean
 
-        If (nPeriodicity = enuPeriodicity.INTRADAILY) Then
+        If (nPeriodicity = enuPeriodicity.enuPeriodMinutes) Then
             Return -1
         End If
 

@@ -124,39 +124,39 @@ Imports VelnoMex
         End Get
     End Property
 
-    Private ReadOnly Property INSLoadSave_IsAvailable(ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements INSLoadSave.IsAvailable
+    Private ReadOnly Property INSLoadSave_IsAvailable(ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal bFuzzyAnswer As Boolean) As Boolean Implements INSLoadSave.IsInstalled
         Get
             ' A fuzzy answer only checks COM registration and creates nothing. Otherwise
             ' Initialize runs and the live objects are tested.
             If bFuzzyAnswer Then
-                If (nSymbolType = enuSymbolType.kStockSymbol Or nSymbolType = enuSymbolType.kIndexSymbol) Then
+                If (nSymbolType = enuSymbolType.enuSymbolTypeStock Or nSymbolType = enuSymbolType.enuSymbolTypeIndex) Then
                     INSLoadSave_IsAvailable = ObjectRegistered(PROGID_TC2000STOCKS)
                 Else
-                    If (nSymbolType = enuSymbolType.kMutualFundSymbol) Then
+                    If (nSymbolType = enuSymbolType.enuSymbolTypeFund) Then
                         INSLoadSave_IsAvailable = ObjectRegistered(PROGID_TC2000FUNDS)
                     Else
                         ' Boolean And and Or do not short-circuit, so both registration checks
                         ' run. For kAllSymbolTypes either stocks or funds is enough, and any other
                         ' type is reported available whenever funds are registered.
-                        INSLoadSave_IsAvailable = ((nSymbolType = enuSymbolType.kAllSymbolTypes) And ObjectRegistered(PROGID_TC2000STOCKS)) Or ObjectRegistered(PROGID_TC2000FUNDS)
+                        INSLoadSave_IsAvailable = ((nSymbolType = CType(-1, enuSymbolType)) And ObjectRegistered(PROGID_TC2000STOCKS)) Or ObjectRegistered(PROGID_TC2000FUNDS)
                     End If
                 End If
             Else
                 Initialize()
-                If (nSymbolType = enuSymbolType.kStockSymbol Or nSymbolType = enuSymbolType.kIndexSymbol) Then
+                If (nSymbolType = enuSymbolType.enuSymbolTypeStock Or nSymbolType = enuSymbolType.enuSymbolTypeIndex) Then
                     INSLoadSave_IsAvailable = Not moStocks Is Nothing
                 Else
-                    If (nSymbolType = enuSymbolType.kMutualFundSymbol) Then
+                    If (nSymbolType = enuSymbolType.enuSymbolTypeFund) Then
                         INSLoadSave_IsAvailable = Not moFunds Is Nothing
                     Else
-                        INSLoadSave_IsAvailable = ((nSymbolType = enuSymbolType.kAllSymbolTypes) And Not (moStocks Is Nothing)) Or Not (moFunds Is Nothing)
+                        INSLoadSave_IsAvailable = ((nSymbolType = CType(-1, enuSymbolType)) And Not (moStocks Is Nothing)) Or Not (moFunds Is Nothing)
                     End If
                 End If
             End If
         End Get
     End Property
 
-    Private ReadOnly Property INSLoadSave_IsValidSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.IsValidSymbol
+    Private ReadOnly Property INSLoadSave_IsValidSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.FullPath
         Get
             ' Every symbol is claimed for this vendor without a lookup.
             INSLoadSave_IsValidSymbol = Me.VendorName
@@ -187,7 +187,7 @@ Imports VelnoMex
 
         ' Stock lists are offered only for stock or index requests, and fund lists only for mutual
         ' fund or all-types requests.
-        If Not moStocks Is Nothing And (nType = enuSymbolType.kStockSymbol Or nType = enuSymbolType.kIndexSymbol) Then
+        If Not moStocks Is Nothing And (nType = enuSymbolType.enuSymbolTypeStock Or nType = enuSymbolType.enuSymbolTypeIndex) Then
             If CLSTC2000Wrapper.TCEnabled(moStocks) Then
                 Call CLSTC2000Wrapper.GetAllChartLists(avListNames, avListTypes, moStocks)
                 If avListNames Is Nothing Then
@@ -204,7 +204,7 @@ Imports VelnoMex
             End If
         End If
 
-        If Not moFunds Is Nothing And (nType = enuSymbolType.kMutualFundSymbol Or nType = enuSymbolType.kAllSymbolTypes) Then
+        If Not moFunds Is Nothing And (nType = enuSymbolType.enuSymbolTypeFund Or nType = CType(-1, enuSymbolType)) Then
             If CLSTC2000Wrapper.TCEnabled(moFunds) Then
                 Call CLSTC2000Wrapper.GetAllChartLists(avListNames, avListTypes, moFunds)
                 If avListNames Is Nothing Then
@@ -286,13 +286,13 @@ Imports VelnoMex
             nStep = 9
             nStep = 10
             asCaption(0) = "Symbol"
-            anType(0) = enuFieldType.kString
+            anType(0) = enuFieldType.enuFieldTypeString
             asCaption(1) = "Name"
-            anType(1) = enuFieldType.kString
+            anType(1) = enuFieldType.enuFieldTypeString
             asCaption(2) = "Start"
-            anType(2) = enuFieldType.kDate
+            anType(2) = enuFieldType.enuFieldTypeDate
             asCaption(3) = "End"
-            anType(3) = enuFieldType.kDate
+            anType(3) = enuFieldType.enuFieldTypeDate
 
             nStep = 11
             For lIndex = 0 To lNumSymbols - 1
@@ -367,17 +367,17 @@ Imports VelnoMex
                     Dim lCat As Integer
                     lCat = CLSTC2000Wrapper.Category(lStock, moStocks) 'Category from the Category manager
                     If lCat = 1 Then 'Example AT&T
-                        tSymbolInfo.nSymbolType = enuSymbolType.kStockSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeStock
                     ElseIf lCat = 2 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kIndexSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeIndex
                     ElseIf lCat = 3 Or lCat = 4 Or lCat = 255 Then 'Example Tech Group
-                        tSymbolInfo.nSymbolType = enuSymbolType.kGroupSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeGroup
                     ElseIf lCat = 7 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kMutualFundSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeFund
                     Else
                         ' Unknown categories default to stock here but to mutual fund in the funds
                         ' branch.
-                        tSymbolInfo.nSymbolType = enuSymbolType.kStockSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeStock
                     End If
 
                     INSLoadSave_GetSymbolInfo = True
@@ -404,15 +404,15 @@ Imports VelnoMex
                     Dim lCat As Integer
                     lCat = CLSTC2000Wrapper.Category(lStock, moFunds) 'Category from the Category manager
                     If lCat = 1 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kStockSymbol 'Example AT&T
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeStock 'Example AT&T
                     ElseIf lCat = 2 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kIndexSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeIndex
                     ElseIf lCat = 3 Or lCat = 4 Or lCat = 255 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kGroupSymbol 'Example Tech Group
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeGroup 'Example Tech Group
                     ElseIf lCat = 7 Then
-                        tSymbolInfo.nSymbolType = enuSymbolType.kMutualFundSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeFund
                     Else
-                        tSymbolInfo.nSymbolType = enuSymbolType.kMutualFundSymbol
+                        tSymbolInfo.nSymbolType = enuSymbolType.enuSymbolTypeFund
                     End If
 
                     INSLoadSave_GetSymbolInfo = True
@@ -427,7 +427,7 @@ Imports VelnoMex
     Private Function INSLoadSave_VendorSymbol(ByVal sOTSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType) As String Implements INSLoadSave.VendorSymbol
         Initialize()
         If Not moTranslation Is Nothing Then
-            If nSymbolType = enuSymbolType.kMutualFundSymbol Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeFund Then
                 INSLoadSave_VendorSymbol = moTranslation.VendorSymbol(VENDORID, VENDORIDNAME, sOTSymbol, sCountry, sExchange, nSymbolType)
             Else
                 INSLoadSave_VendorSymbol = moTranslation.VendorSymbol(VENDORID, VENDORIDNAME, sOTSymbol, sCountry, sExchange, nSymbolType)
@@ -449,7 +449,7 @@ Imports VelnoMex
         Dim alDate() As Integer
 
         ' Monthly bars are not provided, so the function returns 0.
-        If nPeriodicity = enuPeriodicity.kMonthly Then Exit Function
+        If nPeriodicity = enuPeriodicity.enuPeriodMonthly Then Exit Function
 
         If Not Initialize() Then Exit Function
 
@@ -459,7 +459,7 @@ Imports VelnoMex
 
         ' Only mutual funds use the funds object. Every other type, including indexes, goes to the
         ' stocks object.
-        If (nSymbolType = enuSymbolType.kMutualFundSymbol) Then
+        If (nSymbolType = enuSymbolType.enuSymbolTypeFund) Then
             If moFunds Is Nothing Then Exit Function
             If Not CLSTC2000Wrapper.TCEnabled(moFunds) Then Exit Function
 

@@ -127,7 +127,7 @@ Imports System.Globalization
         End Try
     End Function
 
-    Public Sub ShowSettings() Implements INSLoadSave.ShowSettings
+    Public Sub ShowSettings()
         Dim sNativeInfo As String = String.Empty
         Dim bSave As Boolean
         Try
@@ -515,7 +515,7 @@ Imports System.Globalization
             ' A missing Time column is an error only for intraday data. Daily files may carry
             ' dates alone.
             If nTimeIndex = -1 AndAlso nDateTimeIndex = -1 Then
-                If moSettings.nPeriod = enuPeriodicity.PERIOD_INTRADAY Then
+                If moSettings.nPeriod = enuPeriodicity.enuPeriodMinutes Then
                     MsgBox(TL("The time field is missing"), vbInformation, TL("Missing Field"))
                     Return False
                 End If
@@ -545,14 +545,14 @@ Imports System.Globalization
                     If AddDateToDate(adDates(nDate - 1), asFields(nDateIndex)(nDate)) = False Then Return False
                     ' The time is skipped only for daily data without a Time column. In every
                     ' other case the time is added to the date just parsed.
-                    bMilitaryTime = moSettings.nPeriod = enuPeriodicity.PERIOD_DAILY AndAlso nTimeIndex < 0
+                    bMilitaryTime = moSettings.nPeriod = enuPeriodicity.enuPeriodDaily AndAlso nTimeIndex < 0
                     If bMilitaryTime = False AndAlso AddTimeToDate(adDates(nDate - 1), asFields(nTimeIndex)(nDate)) = False Then Return False
                 Next nDate
             Else
                 ReDim adDates(0 To asFields(0).Length - 1)
                 For nDate = 0 To adDates.Length - 1
                     If AddDateToDate(adDates(nDate), asFields(nDateIndex)(nDate)) = False Then Return False
-                    bMilitaryTime = moSettings.nPeriod = enuPeriodicity.PERIOD_DAILY AndAlso nTimeIndex < 0
+                    bMilitaryTime = moSettings.nPeriod = enuPeriodicity.enuPeriodDaily AndAlso nTimeIndex < 0
                     If bMilitaryTime = False AndAlso AddTimeToDate(adDates(nDate - 1), asFields(nTimeIndex)(nDate)) = False Then Return False
                 Next nDate
             End If
@@ -612,7 +612,7 @@ Imports System.Globalization
         Dim nBar As Integer
 
         ' This runs after the time zone conversion, so the shift applies to converted times.
-        If moSettings.nPeriod = enuPeriodicity.PERIOD_INTRADAY Then
+        If moSettings.nPeriod = enuPeriodicity.enuPeriodMinutes Then
 
             If moAdvancedSettings.bBarTimeAtOpen = True Then
                 Exit Sub
@@ -873,7 +873,7 @@ Imports System.Globalization
     ' nSymbolType: the symbol type as enuSymbolType(StockFutureIndex)
     ' nPeriod    : the object periodicity as enuPeriodicity
     ' nCompression: an integer multiply the base periodicity
-    Public Sub GetSymbolInfo(ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String, ByRef nSymbolType As enuSymbolType, ByRef nPeriod As enuPeriodicity, ByRef nCompression As Short) Implements INSLoadSave.GetSymbolInfo
+    Public Sub GetSymbolInfo(ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String, ByRef nSymbolType As enuSymbolType, ByRef nPeriod As enuPeriodicity, ByRef nCompression As Short)
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -1480,7 +1480,7 @@ Imports System.Globalization
             ReDim anType(0 To nNumFields - 1)
 
             asCaption(0) = "Symbol"
-            anType(0) = enuFieldType.CATEGORY
+            anType(0) = enuFieldType.enuFieldTypeString
 
             'Find out how many symbols we have to return.
             oFile = oDirInfo.GetFiles("*.csv")
@@ -1543,7 +1543,7 @@ Imports System.Globalization
                 moSettings.nPeriod = nPeriodicity
                 moSettings.nCompression = nCompression
                 moSettings.sFileFullName = sPath
-                moSettings.nTimeZoneID = enuNSTimeZone.NST_Eastern_ST
+                moSettings.nTimeZoneID = enuNSTimeZone.enuTZEastern
             End If
             ' *****************************************************************************************************
 

@@ -1,6 +1,5 @@
 #Region " Imports "
 Imports ZenveLor
-Imports ZenveLor.IOTDPMgr
 Imports VelnoMex
 Imports VelnoMex.modAppUtils
 Imports VelnoMex.CIni
@@ -110,15 +109,15 @@ Public Class frmFileImportData
             cmbSymbolType.Items.Add("Fund")
         Else
             Select Case goProfile.ProfileType
-                Case enuProfileType.None
+                Case enuProfileType.enuInvalid
                     'Do nothing
-                Case enuProfileType.FundsCustomerPortfolios
+                Case enuProfileType.enuStocks
                     cmbSymbolType.Items.Add("Stock")
                     cmbSymbolType.Items.Add("Index")
-                Case enuProfileType.Futures
+                Case enuProfileType.enuFutures
                     cmbSymbolType.Items.Add("Future")
                     cmbSymbolType.Items.Add("Forex")
-                Case enuProfileType.MutualFunds
+                Case enuProfileType.enuFunds
                     cmbSymbolType.Items.Add("Fund")
             End Select
         End If
@@ -128,7 +127,7 @@ Public Class frmFileImportData
     Friend Sub LoadSettings()
 
         moAdvancedSettings.sFileHeader = moIni.LoadData(INI_SECTION_ADVANCED, "FileHeader", "")
-        moAdvancedSettings.nTimeZoneID = moIni.LoadData(INI_SECTION_ADVANCED, "TimeZoneId", enuNSTimeZone.tzEST)
+        moAdvancedSettings.nTimeZoneID = moIni.LoadData(INI_SECTION_ADVANCED, "TimeZoneId", enuNSTimeZone.enuTZEastern)
         moAdvancedSettings.sDecimalDelimiter = moIni.LoadData(INI_SECTION_ADVANCED, "Delimiter", ".")
         moAdvancedSettings.sGroupingSym = moIni.LoadData(INI_SECTION_ADVANCED, "GroupingSymbol", "NO")
         moAdvancedSettings.bBarTimeAtOpen = moIni.LoadData(INI_SECTION_ADVANCED, "BarTimeAtOpen", True)
@@ -222,7 +221,7 @@ Public Class frmFileImportData
         ' The reference is fetched with Daily, compression 1 and time zone 0 only to read its time
         ' zone.
         oRef = moTradePeriodMgr.GetReference(moSymbolResolved.sSymbol, moSymbolResolved.sCountry, _
-                                                moSymbolResolved.sExchange, enuPeriodicity.Daily, 1, _
+                                                moSymbolResolved.sExchange, enuPeriodicity.enuPeriodDaily, 1, _
                                                 CType(0, enuNSTimeZone), Nothing)
 
         SelectTimeZone(oRef.TimeZone)
@@ -240,21 +239,21 @@ Public Class frmFileImportData
         mbValidData = True
 
         Select Case goProfile.ProfileType
-            Case enuProfileType.FundsCustomerPortfolios
-                If nType = enuSymbolType.Stock Then
+            Case enuProfileType.enuStocks
+                If nType = enuSymbolType.enuSymbolTypeStock Then
                     cmbSymbolType.SelectedIndex = 0
                 Else
                     cmbSymbolType.SelectedIndex = 1
                 End If
-            Case enuProfileType.Futures
-                If nType = enuSymbolType.Future Then
+            Case enuProfileType.enuFutures
+                If nType = enuSymbolType.enuSymbolTypeFuture Then
                     cmbSymbolType.SelectedIndex = 0
                 Else
                     cmbSymbolType.SelectedIndex = 1
                 End If
-            Case enuProfileType.MutualFunds
+            Case enuProfileType.enuFunds
                 cmbSymbolType.SelectedIndex = 0
-            Case enuProfileType.None
+            Case enuProfileType.enuInvalid
                 Log("The symbol Type : " & CInt(nType) & " is not in the list of symbolTypes")
                 cmbSymbolType.SelectedIndex = -1
                 MsgBox(TL("This Type is not in the listed types"), MsgBoxStyle.Information, TL("Type out of range"))
@@ -389,13 +388,13 @@ Public Class frmFileImportData
         ' Matching is case-insensitive on the untranslated item text.
         Select Case CStr(cmbPeriodicity.SelectedItem).ToLower
             Case "minutes"
-                nPeriod = enuPeriodicity.Minute
+                nPeriod = enuPeriodicity.enuPeriodMinutes
             Case "daily"
-                nPeriod = enuPeriodicity.Daily
+                nPeriod = enuPeriodicity.enuPeriodDaily
             Case "weekly"
-                nPeriod = enuPeriodicity.Weekly
+                nPeriod = enuPeriodicity.enuPeriodWeekly
             Case "monthly"
-                nPeriod = enuPeriodicity.Monthly
+                nPeriod = enuPeriodicity.enuPeriodMonthly
         End Select
 
         Return nPeriod
@@ -410,15 +409,15 @@ Public Class frmFileImportData
 
         Select Case CStr(cmbSymbolType.SelectedItem).ToUpper
             Case "STOCK"
-                nSymType = enuSymbolType.Stock
+                nSymType = enuSymbolType.enuSymbolTypeStock
             Case "INDEX"
-                nSymType = enuSymbolType.Index
+                nSymType = enuSymbolType.enuSymbolTypeIndex
             Case "FUTURE"
-                nSymType = enuSymbolType.Future
+                nSymType = enuSymbolType.enuSymbolTypeFuture
             Case "FUND"
-                nSymType = enuSymbolType.Fund
+                nSymType = enuSymbolType.enuSymbolTypeFund
             Case "FOREX"
-                nSymType = enuSymbolType.Forex
+                nSymType = enuSymbolType.enuSymbolTypeForex
         End Select
 
         Return nSymType
@@ -642,7 +641,7 @@ Public Class frmFileImportData
                 Me.cmbTimeZone.Items.Insert(nIdx, New ListItem(nTimeZone, sName))
 
                 'Set EST as the default value
-                If nTimeZone = enuNSTimeZone.tzEST Then
+                If nTimeZone = enuNSTimeZone.enuTZEastern Then
                     Me.cmbTimeZone.SelectedIndex = nIdx
                 End If
 

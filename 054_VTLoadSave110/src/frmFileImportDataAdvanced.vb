@@ -28,12 +28,12 @@ Public Class frmFileImportDataAdvanced
         Dim ntzid As enuNSTimeZone
         Dim sDesc As String = String.Empty
 
-        For ntzid = enuNSTimeZone.NS_TIME_ZONE_GMT_M1200 To enuNSTimeZone.NS_TIME_ZONE_GMT_P1400
+        For ntzid = enuNSTimeZone.enuTZFirst To enuNSTimeZone.enuTZLast
             sDesc = moTimeZoneMgr.GetTimeZoneDisplayName(ntzid)
             If sDesc.Length > 0 Then
                 cmbTimeZone.Items.Insert(ntzid, sDesc)
                 ' GMT+0 is the default until stored settings override it.
-                If ntzid = enuNSTimeZone.NS_TIME_ZONE_GMT_P0000 Then cmbTimeZone.SelectedIndex = ntzid
+                If ntzid = enuNSTimeZone.enuTZGMT Then cmbTimeZone.SelectedIndex = ntzid
             End If
         Next
     End Sub

@@ -6,8 +6,7 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Represents a single instance of a pattern of any pattern/trade type in the VELVALIA Platform
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
-<System.Runtime.InteropServices.Guid("4A88AF28-8B8D-43E6-9BF9-C80FE55550EF"), Microsoft.VisualBasic.ComClass("4A88AF28-8B8D-43E6-9BF9-C80FE55550EF", "BC9EC1A6-92AC-4E4F-B661-829C5B06C148")> Public Class CActivePattern
+<Microsoft.VisualBasic.ComClass("4A88AF28-8B8D-43E6-9BF9-C80FE55550EF", "BC9EC1A6-92AC-4E4F-B661-829C5B06C148")> Public Class CActivePattern
 
 #Region "Private Variables"
     Private msPatternName As String

@@ -11,7 +11,7 @@ Class CNSDisplaySettings
         moIni = oIni
     End Sub
 
-    Public Sub Dispose() Implements ZenveLor.INSDisplaySettings.Dispose
+    Public Sub Dispose()
         ' After Dispose, every read fails because moIni is Nothing. No reload path exists, so a
         ' new instance is needed.
         moIni = Nothing

@@ -6,8 +6,7 @@ Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Exposes error handling setup and re-initialization of this server to applications.
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
-<System.Runtime.InteropServices.Guid("499732FE-623B-46E3-983C-A3293DEE0BA0"), Microsoft.VisualBasic.ComClass("499732FE-623B-46E3-983C-A3293DEE0BA0", "227251E6-D325-4973-BBC4-526502C1ECFB")> _
+<Microsoft.VisualBasic.ComClass("499732FE-623B-46E3-983C-A3293DEE0BA0", "227251E6-D325-4973-BBC4-526502C1ECFB")> _
 Public Class CPatternEngineLib
 
 #Region "Error Handling"

@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports VTStops110.frmStops
-Imports CyvoVio.CPatternPlotManager
+Imports VTPatternEngine110.CPatternPlotManager
 
 ''' <summary>
 ''' Settings dialog for pattern display. The caller passes values to Initialize, shows the form, and

@@ -395,11 +395,11 @@ Public Class CMeasureDirectionLT
             nPeriodicity = oPeriod.BasePeriodicity
             nCompression = oPeriod.BaseCompression
         End If
-        If nPeriodicity = ZenveLor.enuPeriodicity.DAYBAR Then
+        If nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodDaily Then
             GetFullScale = 0.024
-        ElseIf nPeriodicity = ZenveLor.enuPeriodicity.TICK Then
+        ElseIf nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodTicks Then
             GetFullScale = 0.001
-        ElseIf nPeriodicity = ZenveLor.enuPeriodicity.MINUTEBAR Then
+        ElseIf nPeriodicity = ZenveLor.enuPeriodicity.enuPeriodMinutes Then
             ' Minute compressions missing from this table fall back to 0.008. For example,
             ' 7-minute bars are scaled like 30-minute bars.
             Select Case nCompression

@@ -135,7 +135,7 @@ Public Class CMeasureNetPercent
 
             ' Only the last bar of daily data takes the time-ratio path. Every earlier bar, and
             ' any non-daily series, compares against the plain close mnNumBars back.
-            If (lRec < oDP.NumRec - 1) Or (oDP.Periodicity <> ZenveLor.enuPeriodicity.ptPRD_DAILY) Then
+            If (lRec < oDP.NumRec - 1) Or (oDP.Periodicity <> ZenveLor.enuPeriodicity.enuPeriodDaily) Then
                 fOldClose = oDP.Close(lRec - mnNumBars)
             Else
                 ' This path also reads the close one bar before the base bar, so that index must
@@ -274,13 +274,13 @@ Public Class CMeasureNetPercent
         End If
 
         Select Case ePeriodicity
-            Case ZenveLor.enuPeriodicity.ptPRD_YEARLY : eRetVal = 10
-            Case ZenveLor.enuPeriodicity.ptPRD_MONTHLY : eRetVal = 10
-            Case ZenveLor.enuPeriodicity.ptPRD_WEEKLY : eRetVal = 10
-            Case ZenveLor.enuPeriodicity.ptPRD_DAILY : eRetVal = 10
-            Case ZenveLor.enuPeriodicity.ptPRD_INTRA5_MINUTE : eRetVal = 10
-            Case ZenveLor.enuPeriodicity.ptPRD_INTRA5_SECOND : eRetVal = 0.5
-            Case ZenveLor.enuPeriodicity.ptPRD_INTRA5_TICKSIZE
+            Case ZenveLor.enuPeriodicity.enuPeriodYearly : eRetVal = 10
+            Case ZenveLor.enuPeriodicity.enuPeriodMonthly : eRetVal = 10
+            Case ZenveLor.enuPeriodicity.enuPeriodWeekly : eRetVal = 10
+            Case ZenveLor.enuPeriodicity.enuPeriodDaily : eRetVal = 10
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes : eRetVal = 10
+            Case ZenveLor.enuPeriodicity.enuPeriodSeconds : eRetVal = 0.5
+            Case ZenveLor.enuPeriodicity.enuPeriodTicks
                 If nCompression < 5 Then eRetVal = 0.5 Else eRetVal = 2
             ' Periodicities not listed fall back to 10.
             Case Else

@@ -107,7 +107,7 @@ Inherits ZenveLor.CMeasurementBase
 			fClose = oDP.Close(lRec)
 			' Bars before the last one, and every bar on a non-minute chart, use the plain earlier
 			' close. Only the last minute bar, which may still be forming, takes the other branch.
-			If (lRec < (oDP.NumRec - 1)) Or (oDP.Periodicity <> enuPeriodicity.Minutes) Then
+			If (lRec < (oDP.NumRec - 1)) Or (oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
 				fClosePreceding = oDP.Close(lRec - mnNumBars)
 			Else
 				' The branch below also reads the close at lRec - mnNumBars - 1, so that index
@@ -213,19 +213,19 @@ Inherits ZenveLor.CMeasurementBase
 		End If
 
 		Select Case nPeriodicity
-			Case enuPeriodicity.Hours
+			Case enuPeriodicity.enuPeriodHours
 			GetFullScale = 10
-			Case enuPeriodicity.Seconds
+			Case enuPeriodicity.enuPeriodSeconds
 			GetFullScale = 10
-			Case enuPeriodicity.Monthly
+			Case enuPeriodicity.enuPeriodMonthly
 			GetFullScale = 10
-			Case enuPeriodicity.Weekly
+			Case enuPeriodicity.enuPeriodWeekly
 			GetFullScale = 10
-			Case enuPeriodicity.Daily
+			Case enuPeriodicity.enuPeriodDaily
 			GetFullScale = 10
-			Case enuPeriodicity.Ticks
+			Case enuPeriodicity.enuPeriodTicks
 			GetFullScale = 0.5
-			Case enuPeriodicity.Minutes
+			Case enuPeriodicity.enuPeriodMinutes
 			Select Case nCompression
 				Case 1
 					GetFullScale = 0.5

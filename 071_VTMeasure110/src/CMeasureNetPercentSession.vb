@@ -104,7 +104,7 @@ Inherits ZenveLor.CMeasurementBase
 
 			' Needs at least two confirmed daily records at compression 1, or no value is
 			' produced.
-			oDaily = oDP.GetDP(enuDPConfirmation.Confirmed, enuPeriodicity.Daily, 1)
+			oDaily = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			If (oDaily Is Nothing) OrElse (oDaily.NumRec < 2) Then
 				Transform = False
 				Exit Function
@@ -172,7 +172,7 @@ Inherits ZenveLor.CMeasurementBase
 
 			ReDim afValues(oDP.NumRec - 1)
 
-			oDaily = oDP.GetDP(enuDPConfirmation.Confirmed, enuPeriodicity.Daily, 1)
+			oDaily = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			If (oDaily Is Nothing) OrElse (oDaily.NumRec < 2) Then
 				TransformAll = False
 				Exit Function

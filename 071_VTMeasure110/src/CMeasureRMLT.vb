@@ -85,7 +85,7 @@ Public Class CMeasureRMLT
             If sTicker.Length = 0 Then sTicker = "SPY"
             ' The index series is read with the chart's own record numbers, so GetData has to
             ' return values aligned bar for bar with oDP.
-            afMarket = moDataCache.GetData(oDP, sTicker, oDP.Country, "", enuSymbolType.Index, CCustomDataCache.enuField.Close)
+            afMarket = moDataCache.GetData(oDP, sTicker, oDP.Country, "", enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
             
             ' Only the earlier closes are divisors, so only they are checked; a non-positive one
             ' gives 0 instead of a division by zero. Example: Periods 20, stock 100 to 110 (1.10),
@@ -138,7 +138,7 @@ Public Class CMeasureRMLT
             
             sTicker = goGlobals.goIni.LoadData("Options", "MarketSymbol", "SPY")
             If sTicker.Length = 0 Then sTicker = "SPY"
-            afMarket = moDataCache.GetData(oDP, sTicker, oDP.Country, "", enuSymbolType.Index, CCustomDataCache.enuField.Close)
+            afMarket = moDataCache.GetData(oDP, sTicker, oDP.Country, "", enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
             
             ' ReDim zero-fills the array, so entries before Periods remain 0.
             ReDim afValues(oDP.NumRec - 1)
@@ -200,25 +200,25 @@ Public Class CMeasureRMLT
         
         Select Case ePeriodicity
             
-            Case enuPeriodicity.TickBased
+            Case enuPeriodicity.enuPeriodTicks
                 GetFullScale = 10
             
-            Case enuPeriodicity.VolumeBased
+            Case enuPeriodicity.enuPeriodVolume
                 GetFullScale = 10
             
-            Case enuPeriodicity.RangeBased
+            Case enuPeriodicity.enuPeriodRange
                 GetFullScale = 10
             
-            Case enuPeriodicity.RenkoBased
+            Case enuPeriodicity.enuPeriodRenko
                 GetFullScale = 10
             
-            Case enuPeriodicity.PointFigureBased
+            Case enuPeriodicity.enuPeriodPointAndFigure
                 GetFullScale = 10
             
-            Case enuPeriodicity.DayBased
+            Case enuPeriodicity.enuPeriodDaily
                 GetFullScale = 1 / 2
             
-            Case enuPeriodicity.MinuteBased
+            Case enuPeriodicity.enuPeriodMinutes
                 If nCompression < 5 Then
                     GetFullScale = 1 / 2
                 Else

@@ -82,7 +82,7 @@ Imports VelnoMex
             If sMarketSymbol.Length = 0 Then sMarketSymbol = "SPY"
             ' The market series is read with the same record numbers as the security, so the two
             ' series must line up bar for bar.
-            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.VTSYMBOLTYPEINDEX, CCustomDataCache.enuField.FIELDClose)
+            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
             ' A zero or negative base close on either side would break the division, so such bars
             ' report 0.
             If MarketClose(lRec - Periods) > 0 And oDP.Close(lRec - Periods) > 0 Then
@@ -126,7 +126,7 @@ Imports VelnoMex
             lClose = oDP.ArrClose
             sMarketSymbol = (modUtilityMain.goGlobals.goIni.LoadData("Options", "MarketSymbol", "SPY"))
             If sMarketSymbol.Length = 0 Then sMarketSymbol = "SPY"
-            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.VTSYMBOLTYPEINDEX, CCustomDataCache.enuField.FIELDClose)
+            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
 
             ' One slot per bar. Slots below Periods stay 0.
             ReDim afValues(oDP.NumRec - 1)
@@ -176,19 +176,19 @@ Imports VelnoMex
         End If
 
         Select Case ePeriodicity
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYDaily
+            Case ZenveLor.enuPeriodicity.enuPeriodDaily
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYHour
+            Case ZenveLor.enuPeriodicity.enuPeriodHours
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYIntraday
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYMonthly
+            Case ZenveLor.enuPeriodicity.enuPeriodMonthly
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYWeekly
+            Case ZenveLor.enuPeriodicity.enuPeriodWeekly
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYYearly
+            Case ZenveLor.enuPeriodicity.enuPeriodYearly
                 Return 0.5
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYMinute
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes
                 ' Minute bars with compression under 5 get 0.5, and longer minute bars get 2.
                 If nCompression < 5 Then Return 0.5 Else Return 2
             Case Else
@@ -230,7 +230,7 @@ Imports VelnoMex
                     ' CType rounds halves to even, so 12.5 becomes 12 and 13.5 becomes 14.
                     Periods = CType(fValue, Integer)
                     ' The rounded count is also handed to the base class.
-                    MyBase.Parameter(0) = Periods
+                    MyBase.ParameterValue(0) = Periods
                 Case Else
 
             End Select

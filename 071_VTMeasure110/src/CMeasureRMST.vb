@@ -82,7 +82,7 @@ Imports VelnoMex
             If sMarketSymbol.Length = 0 Then sMarketSymbol = "SPY"
             ' The market closes are indexed by the security's record numbers, so both series must
             ' align bar for bar.
-            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.VTSYMBOLTYPEINDEX, CCustomDataCache.enuField.FIELDClose)
+            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
             ' If either base close is zero or negative, the bar reports 0 instead of dividing by
             ' it.
             If MarketClose(lRec - Periods) > 0 And oDP.Close(lRec - Periods) > 0 Then
@@ -126,7 +126,7 @@ Imports VelnoMex
             lClose = oDP.ArrClose
             sMarketSymbol = (modUtilityMain.goGlobals.goIni.LoadData("Options", "MarketSymbol", "SPY"))
             If sMarketSymbol.Length = 0 Then sMarketSymbol = "SPY"
-            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.VTSYMBOLTYPEINDEX, CCustomDataCache.enuField.FIELDClose)
+            MarketClose = moDataCache.GetData(oDP, sMarketSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeIndex, CCustomDataCache.enuField.Close)
 
             ' Sized to NumRec, and slots below Periods are left at 0.
             ReDim afValues(oDP.NumRec - 1)
@@ -175,19 +175,19 @@ Imports VelnoMex
         End If
 
         Select Case ePeriodicity
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYDaily
+            Case ZenveLor.enuPeriodicity.enuPeriodDaily
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYHour
+            Case ZenveLor.enuPeriodicity.enuPeriodHours
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYIntraday
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYMonthly
+            Case ZenveLor.enuPeriodicity.enuPeriodMonthly
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYWeekly
+            Case ZenveLor.enuPeriodicity.enuPeriodWeekly
                 Return 10
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYYearly
+            Case ZenveLor.enuPeriodicity.enuPeriodYearly
                 Return 0.5
-            Case ZenveLor.enuPeriodicity.VTPERIODICITYMinute
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes
                 ' Minute compression below 5 gives 0.5, and anything else gives 2.
                 If nCompression < 5 Then Return 0.5 Else Return 2
             Case Else
@@ -229,7 +229,7 @@ Imports VelnoMex
                     ' Halves round to even here, so 12.5 becomes 12.
                     Periods = CType(fValue, Integer)
                     ' The rounded value is mirrored to the base class.
-                    MyBase.Parameter(0) = Periods
+                    MyBase.ParameterValue(0) = Periods
                 Case Else
 
             End Select

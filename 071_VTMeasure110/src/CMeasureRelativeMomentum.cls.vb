@@ -83,7 +83,7 @@ Public Class CMeasureRelativeMomentum
             If sSymbol.Length = 0 Then sSymbol = "SPY"
             ' afM is read with the same record indexes as afC. This relies on the cache returning
             ' one market close per bar of oDP.
-            afM = moDataCache.GetData(oDP, sSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuFund, VelnoMex.CCustomDataCache.enuField.Close)
+            afM = moDataCache.GetData(oDP, sSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeFund, VelnoMex.CCustomDataCache.enuField.Close)
 
             'Check for insufficient data.
             If afC.Length <= lRec OrElse afM.Length <= lRec Then Return False
@@ -250,7 +250,7 @@ Public Class CMeasureRelativeMomentum
             'Get market symbol.
             sSymbol = VelnoMex.modUtilityMain.goGlobals.goIni.LoadData("Options", "MarketSymbol", "SPY")
             If sSymbol.Length = 0 Then sSymbol = "SPY"
-            afM = moDataCache.GetData(oDP, sSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuFund, VelnoMex.CCustomDataCache.enuField.Close)
+            afM = moDataCache.GetData(oDP, sSymbol, oDP.Country, "", ZenveLor.enuSymbolType.enuSymbolTypeFund, VelnoMex.CCustomDataCache.enuField.Close)
 
             ' ReDim zero-fills, so any record not computed below plots as 0.
             ReDim afValues(oDP.NumRec - 1)
@@ -428,21 +428,21 @@ Public Class CMeasureRelativeMomentum
         End If
 
         Select Case nPeriodicity
-            Case ZenveLor.enuPeriodicity.enuYear
+            Case ZenveLor.enuPeriodicity.enuPeriodYearly
                 GetFullScale = 10
-            Case ZenveLor.enuPeriodicity.enuMonth
+            Case ZenveLor.enuPeriodicity.enuPeriodMonthly
                 GetFullScale = 10
-            Case ZenveLor.enuPeriodicity.enuWeek
+            Case ZenveLor.enuPeriodicity.enuPeriodWeekly
                 GetFullScale = 10
-            Case ZenveLor.enuPeriodicity.enuDay
+            Case ZenveLor.enuPeriodicity.enuPeriodDaily
                 GetFullScale = 10
-            Case ZenveLor.enuPeriodicity.Minute
+            Case ZenveLor.enuPeriodicity.enuPeriodMinutes
                 GetFullScale = 10
-            Case ZenveLor.enuPeriodicity.number
+            Case ZenveLor.enuPeriodicity.enuPeriodTicks
                 GetFullScale = 0.5
 
             ' Hour bars with compression under 5 use 0.5, and 5 or more use 2.
-            Case ZenveLor.enuPeriodicity.Hour
+            Case ZenveLor.enuPeriodicity.enuPeriodHours
                 If nCompression < 5 Then
                     GetFullScale = 0.5
                 Else
@@ -506,7 +506,7 @@ Public Class CMeasureRelativeMomentum
                     ' CInt rounds half to even, so 2.5 becomes 2. The base class is kept in step
                     ' with the stored value.
                     mnNumBars = CInt(fValue)
-                    MyBase.Parameter(0) = mnNumBars
+                    MyBase.ParameterValue(0) = mnNumBars
             End Select
         End Set
     End Property

@@ -353,12 +353,12 @@ Public Class CMeasureReversalLT
         ' Daily and longer bars, and any periodicity not listed, keep the per-1000 value
         ' unchanged.
         Select Case Periodicity
-            Case enuPeriodicity.Day, enuPeriodicity.Week, enuPeriodicity.Month, enuPeriodicity.Quarter, enuPeriodicity.Year
+            Case enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly, enuPeriodicity.enuPeriodMonthly, enuPeriodicity.enuPeriodQuarterly, enuPeriodicity.enuPeriodYearly
                 Return (1)
-            Case enuPeriodicity.Tick
+            Case enuPeriodicity.enuPeriodTicks
                 Return (0.5F)
             ' Unlisted minute compressions fall back to a divisor of 2.
-            Case enuPeriodicity.Minute 'time-based compression
+            Case enuPeriodicity.enuPeriodMinutes 'time-based compression
                 Select Case Compression
                     Case 1
                         Return (0.5F)

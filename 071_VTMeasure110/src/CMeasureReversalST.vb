@@ -178,25 +178,25 @@ Imports ZenveLor
         
         Select Case ePeriodicity
             
-            Case enuPeriodicity.TickBased
+            Case enuPeriodicity.enuPeriodTicks
                 GetFullScale = 10
             
-            Case enuPeriodicity.VolumeBased
+            Case enuPeriodicity.enuPeriodVolume
                 GetFullScale = 10
             
-            Case enuPeriodicity.RangeBased
+            Case enuPeriodicity.enuPeriodRange
                 GetFullScale = 10
             
-            Case enuPeriodicity.RenkoBased
+            Case enuPeriodicity.enuPeriodRenko
                 GetFullScale = 10
             
-            Case enuPeriodicity.PointFigureBased
+            Case enuPeriodicity.enuPeriodPointAndFigure
                 GetFullScale = 10
             
-            Case enuPeriodicity.DayBased
+            Case enuPeriodicity.enuPeriodDaily
                 GetFullScale = 1 / 2
             
-            Case enuPeriodicity.MinuteBased
+            Case enuPeriodicity.enuPeriodMinutes
                 
                 nComp = nCompression
                 

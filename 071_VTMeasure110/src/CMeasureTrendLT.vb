@@ -246,19 +246,19 @@ Imports VelnoMex
         ' times larger than the same ratio on daily bars at 0.2. No branch returns 0, so the
         ' callers never divide by zero here.
         Select Case nPeriodicity
-            Case enuPeriodicity.Yearly
+            Case enuPeriodicity.enuPeriodYearly
                 Return 0.2!
-            Case enuPeriodicity.Monthly
+            Case enuPeriodicity.enuPeriodMonthly
                 Return 0.2!
-            Case enuPeriodicity.Weekly
+            Case enuPeriodicity.enuPeriodWeekly
                 Return 0.2!
-            Case enuPeriodicity.Daily
+            Case enuPeriodicity.enuPeriodDaily
                 Return 0.2!
-            Case enuPeriodicity.Hourly
+            Case enuPeriodicity.enuPeriodHours
                 Return 0.2!
-            Case enuPeriodicity.Tick
+            Case enuPeriodicity.enuPeriodTicks
                 Return 0.01!
-            Case enuPeriodicity.TimeBased
+            Case enuPeriodicity.enuPeriodMinutes
                 Select Case nCompression
                     Case 1
                         Return 0.01!

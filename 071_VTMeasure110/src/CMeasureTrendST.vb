@@ -176,15 +176,15 @@ Public Class CMeasureTrendST
 		End Select
 
 		Select Case udtPeriodicity
-			Case ZenveLor.enuPeriodicity.YearlyPeriodicity : GetFullScale = 0.2
-			Case ZenveLor.enuPeriodicity.QuarterlyPeriodicity : GetFullScale = 0.2
-			Case ZenveLor.enuPeriodicity.MonthlyPeriodicity : GetFullScale = 0.2
-			Case ZenveLor.enuPeriodicity.WeeklyPeriodicity : GetFullScale = 0.2
-			Case ZenveLor.enuPeriodicity.DailyPeriodicity : GetFullScale = 0.2
+			Case ZenveLor.enuPeriodicity.enuPeriodYearly : GetFullScale = 0.2
+			Case ZenveLor.enuPeriodicity.enuPeriodQuarterly : GetFullScale = 0.2
+			Case ZenveLor.enuPeriodicity.enuPeriodMonthly : GetFullScale = 0.2
+			Case ZenveLor.enuPeriodicity.enuPeriodWeekly : GetFullScale = 0.2
+			Case ZenveLor.enuPeriodicity.enuPeriodDaily : GetFullScale = 0.2
 			' Tick bars use 0.01, one-minute bars use 0.02, and every other intraday size uses
 			' 0.03.
-			Case ZenveLor.enuPeriodicity.TickPeriodicity : GetFullScale = 0.01
-			Case ZenveLor.enuPeriodicity.IntradayPeriodicity
+			Case ZenveLor.enuPeriodicity.enuPeriodTicks : GetFullScale = 0.01
+			Case ZenveLor.enuPeriodicity.enuPeriodMinutes
 				Select Case nCompression
 					Case 1 : GetFullScale = 0.02
 					Case 5 : GetFullScale = 0.03

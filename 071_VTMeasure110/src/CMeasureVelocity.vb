@@ -106,7 +106,7 @@ Public Class CMeasureVelocity
 
 			fClose = oDP.Close(lRec)
 			' Every bar except the last intraday one uses the plain close MOM_BARS back.
-			If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.IntradayPeriodicity Then
+			If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
 				fCloseBack = oDP.Close(lRec - MOM_BARS)
 			Else
 				' Keeps lRec - 1 - MOM_BARS a valid index.
@@ -231,13 +231,13 @@ Public Class CMeasureVelocity
 		End Select
 
 		Select Case udtPeriodicity
-			Case ZenveLor.enuPeriodicity.YearlyPeriodicity : GetFullScale = 10
-			Case ZenveLor.enuPeriodicity.QuarterlyPeriodicity : GetFullScale = 10
-			Case ZenveLor.enuPeriodicity.MonthlyPeriodicity : GetFullScale = 10
-			Case ZenveLor.enuPeriodicity.WeeklyPeriodicity : GetFullScale = 10
-			Case ZenveLor.enuPeriodicity.DailyPeriodicity : GetFullScale = 10
-			Case ZenveLor.enuPeriodicity.TickPeriodicity : GetFullScale = 2
-			Case ZenveLor.enuPeriodicity.IntradayPeriodicity
+			Case ZenveLor.enuPeriodicity.enuPeriodYearly : GetFullScale = 10
+			Case ZenveLor.enuPeriodicity.enuPeriodQuarterly : GetFullScale = 10
+			Case ZenveLor.enuPeriodicity.enuPeriodMonthly : GetFullScale = 10
+			Case ZenveLor.enuPeriodicity.enuPeriodWeekly : GetFullScale = 10
+			Case ZenveLor.enuPeriodicity.enuPeriodDaily : GetFullScale = 10
+			Case ZenveLor.enuPeriodicity.enuPeriodTicks : GetFullScale = 2
+			Case ZenveLor.enuPeriodicity.enuPeriodMinutes
 				' Shorter bars get smaller divisors: 2 for one-minute and tick bars, 3 for
 				' five-minute bars, and 10 for every other intraday size.
 				Select Case nCompression

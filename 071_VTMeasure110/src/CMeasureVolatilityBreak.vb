@@ -149,15 +149,15 @@ Public Class CMeasureVolatilityBreak
             pfCalculations(0) = MID_PERIODS       '# of periods to calculate
             ' fVolatility below is read from this 15-period CloseRecentLLV calculation on the
             ' close.
-            oPicPriceCalc = oDPBase.GetDPCalculation(enuDPCalculationType.CloseRecentLLV, enuTerm.Close, pfCalculations) 'LLV
+            oPicPriceCalc = oDPBase.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, pfCalculations) 'LLV
             ReDim pfCalculations(0)
             pfCalculations(0) = EMA_PERIODS  '# of periods to calculate
-            oMedianCalc = oDPBase.GetDPCalculation(enuDPCalculationType.CloseMedianEMA, enuTerm.Close, pfCalculations)
+            oMedianCalc = oDPBase.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, pfCalculations)
 
             ' Past records and non-intraday data use the stored calculation values. Only the last
             ' record of intraday data goes through CalculateTimeRatio with the previous and
             ' current values. lRec - 1 is valid there because lRec is at least 15.
-            If (lRec < oDP.NumRec - 1) Or (oDP.Periodicity <> enuPeriodicity.Intraday) Then
+            If (lRec < oDP.NumRec - 1) Or (oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
                 fVolatility = oPicPriceCalc.SingleData(0, lRec)
                 fMedianMidpoint = oMedianCalc.SingleData(0, lRec)
             Else
@@ -241,12 +241,12 @@ Public Class CMeasureVolatilityBreak
             Const MID_PERIODS As Single = 15      '# of periods for our Volatility and AVBO measurement(HHV and LLV)
 
             pfCalculations(0) = MID_PERIODS       '# of periods to calculate
-            oCalculation = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.CloseRecentLLV, enuTerm.Close, pfCalculations) 'LLV
+            oCalculation = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, pfCalculations) 'LLV
             adVolatility = oCalculation.ArraySingleData(0)   'need to assign our first calculation
 
             ReDim pfCalculations(0)
             pfCalculations(0) = EMA_PERIODS  '# of periods to calculate
-            oCalculation = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.CloseMedianEMA, enuTerm.Close, pfCalculations)
+            oCalculation = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, pfCalculations)
             adMedianMidpoint = oCalculation.ArraySingleData(0)
 
             'NOW DO CALCULCATION PER REC!!!!
@@ -334,9 +334,9 @@ Public Class CMeasureVolatilityBreak
 
 
         Select Case nPeriodicity
-            Case enuPeriodicity.EOD
+            Case enuPeriodicity.enuPeriodDaily
                 Return 1.0F
-            Case enuPeriodicity.Intraday
+            Case enuPeriodicity.enuPeriodMinutes
                 Select Case nCompression
                     Case 1
                         Return 10.0F
@@ -351,15 +351,15 @@ Public Class CMeasureVolatilityBreak
                     Case Else
                         Return 3.0F
                 End Select
-            Case enuPeriodicity.Week
+            Case enuPeriodicity.enuPeriodWeekly
                 Return 1.0F
-            Case enuPeriodicity.Month
+            Case enuPeriodicity.enuPeriodMonthly
                 Return 1.0F
-            Case enuPeriodicity.Quarter
+            Case enuPeriodicity.enuPeriodQuarterly
                 Return 1.0F
-            Case enuPeriodicity.Year
+            Case enuPeriodicity.enuPeriodYearly
                 Return 1.0F
-            Case enuPeriodicity.Ticks
+            Case enuPeriodicity.enuPeriodTicks
                 Return 10.0F
             Case Else
                 Return 1.0!

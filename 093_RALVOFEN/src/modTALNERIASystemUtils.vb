@@ -669,7 +669,7 @@ Public Module modTALNERIASystemUtils
         j = 0
 
         For i = 0 To oInd.NumParameters - 1
-            j = j
+            oInd.ParameterValue(i) = oMe.ParameterValue(j)
             j = j + 1
         Next
 

@@ -16,7 +16,7 @@ namespace EliteBrokerServer
     public interface IEliteBrokerService
     {
         [OperationContract] void Connect();
-        [OperationContract(IsTerminating = true)] void Disconnect();
+        [OperationContract] void Disconnect();
         [OperationContract] void ImAlive();
         [OperationContract] CSWLiveResult Login(string sDalrizaID, string sPassword, string sClientVersion, string sProtocolVersion, string sOSVersion);
         [OperationContract] CCreateAccountResult CreateAccount(ISWLiveEliteAccount oAccount);
@@ -46,7 +46,14 @@ namespace EliteBrokerServer
         ISWLiveEliteBrokerClient Client { get { return OperationContext.Current.GetCallbackChannel<ISWLiveEliteBrokerClient>(); } }
 
         public void Connect() { }
-        public void Disconnect() { bLoggedIn = false; }
+        public void Disconnect()
+        {
+            // The session ends here: its channel closes once the answer is sent, which also ends
+            // the client's callback channel.
+            bLoggedIn = false;
+            var oChannel = OperationContext.Current.Channel;
+            OperationContext.Current.OperationCompleted += (s, e) => oChannel.Close();
+        }
         public void ImAlive() { }
 
         public CSWLiveResult Login(string sDalrizaID, string sPassword, string sClientVersion, string sProtocolVersion, string sOSVersion)

@@ -94,16 +94,21 @@ Public Class DrawingTests
         Assert.Equal(New String() {"26.18", "61.8%", "30.00", "100%", "36.18", "161.8%"}, oChart.Texts.ToArray())
     End Sub
 
-    <Fact>
-    Public Sub RegressionChannelFitsTheClosesAndBoundsTheFarthestBar()
-        ' Closes rise 2 a bar from 10; bar 2's high stands 3 above its close, the rest 1.
-        Dim oDP As New CMadeData(New Single() {10, 11, 9}, New Single() {12, 13, 11}, New Single() {14, 17, 13}, New Single() {16, 17, 15}, New Single() {18, 19, 17})
+    ''' <summary>
+    ''' The channel's middle line is the least-squares fit of the closes, also for a flat run, and
+    ''' its sides stand off it by the bar that strays farthest: bar 2, whose high is 3 above its close.
+    ''' </summary>
+    <Theory>
+    <InlineData(2.0!, 18.0!)>
+    <InlineData(0.0!, 10.0!)>
+    Public Sub RegressionChannelFitsTheClosesAndBoundsTheFarthestBar(ByVal fRise As Single, ByVal fEnd As Single)
+        Dim oDP As New CMadeData(Enumerable.Range(0, 5).Select(Function(i) New Single() {10 + fRise * i, 10 + fRise * i + If(i = 2, 3, 1), 10 + fRise * i - 1}).ToArray())
         Dim oChannel As New CDrawRegressionChannel
         Dim oChart As CMadeChart = NewChart(oDP, oChannel)
 
         oChart.Place(oChannel, 0, 10, 4, 12)
 
-        Assert.Equal(New Single()() {New Single() {0, 10, 4, 18}, New Single() {0, 7, 4, 15}, New Single() {0, 13, 4, 21}}, Drawn(oChart))
+        Assert.Equal(New Single()() {New Single() {0, 10, 4, fEnd}, New Single() {0, 7, 4, fEnd - 3}, New Single() {0, 13, 4, fEnd + 3}}, Drawn(oChart))
     End Sub
 
     ''' <summary>
