@@ -27,6 +27,37 @@ namespace System.Runtime.InteropServices
             return (int)Invoke("ReleaseComObject", new[] { typeof(object) }, o);
         }
 
+        // Native memory and structure marshalling (091's feed and the NeXX API stand-in).
+        public static int SizeOf(Type t)
+        {
+            return (int)Invoke("SizeOf", new[] { typeof(Type) }, t);
+        }
+
+        public static IntPtr AllocHGlobal(int cb)
+        {
+            return (IntPtr)Invoke("AllocHGlobal", new[] { typeof(int) }, cb);
+        }
+
+        public static void FreeHGlobal(IntPtr hglobal)
+        {
+            Invoke("FreeHGlobal", new[] { typeof(IntPtr) }, hglobal);
+        }
+
+        public static void StructureToPtr(object structure, IntPtr ptr, bool fDeleteOld)
+        {
+            Invoke("StructureToPtr", new[] { typeof(object), typeof(IntPtr), typeof(bool) }, structure, ptr, fDeleteOld);
+        }
+
+        public static object PtrToStructure(IntPtr ptr, Type structureType)
+        {
+            return Invoke("PtrToStructure", new[] { typeof(IntPtr), typeof(Type) }, ptr, structureType);
+        }
+
+        public static void DestroyStructure(IntPtr ptr, Type structuretype)
+        {
+            Invoke("DestroyStructure", new[] { typeof(IntPtr), typeof(Type) }, ptr, structuretype);
+        }
+
         private static object Invoke(string name, Type[] argTypes, params object[] args)
         {
             try

@@ -293,6 +293,8 @@ public class RTManager : IOTRealTimeClient
 			mbEnabled = true;
 			mbPaused = false;
             mThreadSynch = new frmThreadSynch();
+            // Invoke needs the form's window: made now, on the thread that creates the manager.
+            IntPtr hWnd = mThreadSynch.Handle;
 		}
 		catch (Exception e)
 		{
@@ -394,7 +396,7 @@ public class RTManager : IOTRealTimeClient
 			if (moRTObject == null)
 				return false;
 
-			return moRTObject.get_Connected(nServiceType);
+			return moRTObject[nServiceType];
 		}
 		catch (Exception e)
 		{
@@ -688,7 +690,7 @@ public class RTManager : IOTRealTimeClient
 			try
 			{
 
-				if (nPriority == enuEventPriority.Normal)
+				if (nPriority == enuEventPriority.enuPriorityNone)
 				{
 					// When the processing manager reports no change, the queues are left
 					// untouched.

@@ -158,11 +158,11 @@ Friend Class ctlAccounts
 
             ' Any other TaxType leaves the text from the previously shown account in place.
             Select Case .TaxType
-                Case IAccount.enuTaxType.Taxable
+                Case IAccount.enuTaxType.enuTaxable
                     lblTypeValue.Text = TL("Taxable")
-                Case IAccount.enuTaxType.TaxDeferred
+                Case IAccount.enuTaxType.enuTaxDeferred
                     lblTypeValue.Text = TL("Tax-Deferred")
-                Case IAccount.enuTaxType.Paper
+                Case IAccount.enuTaxType.enuPaper
                     lblTypeValue.Text = TL("Paper")
             End Select
             ' The result is "Notification Confirmation Required" or "Notification Confirmation Not
@@ -174,20 +174,20 @@ Friend Class ctlAccounts
             ' Rounding to 5 places keeps sub-cent rates visible, for example 0.123456 becomes
             ' 0.12346.
             lblStocksValue.Text = Math.Round(.Commissions.CommissionStocks, 5) & _
-                IIf(.Commissions.CommissionTypeStocks = enuCalculationMethod.Value, sCurSymbol, " %") & _
-                IIf(.Commissions.CommissionReferenceStocks = enuCommissionReference.PerShare, " per Share", " per Trade")
+                IIf(.Commissions.CommissionTypeStocks = enuCalculationMethod.enuCalculationMethodNet, sCurSymbol, " %") & _
+                IIf(.Commissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract, " per Share", " per Trade")
 
             lblIncrementalStocksValue.Text = "No incremental commission"
             If .Commissions.IncrementalCommissionEnabled Then
                 lblIncrementalStocksValue.Text = Math.Round(.Commissions.IncrementalCommission, 5) & _
-                    IIf(.Commissions.IncrementalCommissionType = enuCalculationMethod.Value, sCurSymbol, " %") & _
+                    IIf(.Commissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodNet, sCurSymbol, " %") & _
                     " per Share over " & .Commissions.IncrementalCommissionLimit & " Shares"
             End If
 
             lblMaxStocksValue.Text = "No maximum commission"
             If .Commissions.MaxCommissionEnabled Then
                 lblMaxStocksValue.Text = Math.Round(.Commissions.MaxCommission, 5) & _
-                                IIf(.Commissions.MaxCommissionType = enuCalculationMethod.Value, sCurSymbol, " %") & " per Trade Max"
+                                IIf(.Commissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodNet, sCurSymbol, " %") & " per Trade Max"
             End If
 
             lblMinStocksValue.Text = "No minimum commission"
@@ -197,13 +197,13 @@ Friend Class ctlAccounts
             End If
 
             lblFundsValue.Text = Math.Round(.Commissions.CommissionFunds, 5) & _
-                IIf(.Commissions.CommissionTypeFunds = enuCalculationMethod.Value, sCurSymbol, " %") & _
+                IIf(.Commissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet, sCurSymbol, " %") & _
                 " per Trade"
 
             ' A PerShare reference is labelled per Contract for futures.
             lblFuturesValue.Text = Math.Round(.Commissions.CommissionFutures, 5) & _
-                IIf(.Commissions.CommissionTypeFutures = enuCalculationMethod.Value, sCurSymbol, " %") & _
-                IIf(.Commissions.CommissionReferenceFutures = enuCommissionReference.PerShare, " per Contract", " per Trade")
+                IIf(.Commissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodNet, sCurSymbol, " %") & _
+                IIf(.Commissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract, " per Contract", " per Trade")
 
             ' Both option parts are always shown and carry no currency symbol, even when one of
             ' them is zero.

@@ -310,7 +310,7 @@ Friend Class ctlCashTransactions
 
         VelnoMex.CGrid.InitGrid(tdbCashTrans)
         VelnoMex.CGrid.LoadGrid(oINI, tdbCashTrans, naColumnWidths)
-        moGridTransactions = New VelnoMex.CGrid(tdbCashTrans, VelnoMex.CGrid.enuMultiSelect.SingleRowSelect, True)
+        moGridTransactions = New VelnoMex.CGrid(tdbCashTrans, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectNone, True)
 
         moGridTransactions.PageOneRow = True
 
@@ -396,7 +396,7 @@ Friend Class ctlCashTransactions
             ' Any other transaction type fills only Date, Memo, Account Name and Transaction
             ' Number; Type and the amount columns stay empty.
             Select Case transTransaction.nTransType
-                Case ZenveLor.IAccount.enuTransactionType.kTransCash
+                Case ZenveLor.IAccount.enuTransactionType.enuDeposit
                     drTransaction("Type") = "Deposit"
                     drTransaction("In") = transTransaction.dAmount
                     drTransaction("Out") = 0
@@ -404,13 +404,13 @@ Friend Class ctlCashTransactions
                     drTransaction("Net(+/-)") = transTransaction.dAmount
                 ' Out and Net both get the negated amount. For example, dAmount 250 gives Out -250
                 ' and Net -250.
-                Case ZenveLor.IAccount.enuTransactionType.kTransCheck
+                Case ZenveLor.IAccount.enuTransactionType.enuWithdrawal
                     drTransaction("Type") = "Withdrawal"
                     drTransaction("In") = 0
                     drTransaction("Out") = -transTransaction.dAmount
                     drTransaction("Fees") = 0
                     drTransaction("Net(+/-)") = -transTransaction.dAmount
-                Case ZenveLor.IAccount.enuTransactionType.kTransFee
+                Case ZenveLor.IAccount.enuTransactionType.enuFee
                     drTransaction("Type") = "Fee"
                     drTransaction("In") = 0
                     drTransaction("Out") = 0

@@ -245,16 +245,16 @@ Friend Class ctlHistOrders
             ' colouring below applies only to the other events.
             Select Case eOrderEvent
 
-                Case IOrder.enuOrderEvent.AsOfClosePrice
+                Case IOrder.enuOrderEvent.enuOrderAsOfClosePrice
                     Exit Sub
 
-                Case IOrder.enuOrderEvent.CloseAlertExceeded
+                Case IOrder.enuOrderEvent.enuOrderCloseAlertExceeded
                     Exit Sub
 
-                Case IOrder.enuOrderEvent.ExpirationCancel
+                Case IOrder.enuOrderEvent.enuOrderExpired
                     Exit Sub
 
-                Case IOrder.enuOrderEvent.PriceAlertExceeded
+                Case IOrder.enuOrderEvent.enuOrderPriceAlertExceeded
                     Exit Sub
 
             End Select
@@ -269,20 +269,20 @@ Friend Class ctlHistOrders
                 eOrderAction = CType(Me.mdvHistOrders.Item(e.Row).Item("Order Action"), IOrder.enuOrderAction)
                 Select Case eOrderAction
 
-                    Case IOrder.enuOrderAction.Buy
+                    Case IOrder.enuOrderAction.enuBuy
                         ' FromOle reads the integer as &H00BBGGRR. For example, BUY_COLOR &H80FF80
                         ' gives red &H80, green &HFF, blue &H80.
                         e.CellStyle.BackColor = ColorTranslator.FromOle(BUY_COLOR)
 
-                    Case IOrder.enuOrderAction.BuyCover
+                    Case IOrder.enuOrderAction.enuCover
                         ' BuyCover and SellShort share STOP_COLOR. &HCF8F11 gives red &H11, green
                         ' &H8F, blue &HCF.
                         e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
 
-                    Case IOrder.enuOrderAction.SellShort
+                    Case IOrder.enuOrderAction.enuSellShort
                         e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
 
-                    Case IOrder.enuOrderAction.Sell
+                    Case IOrder.enuOrderAction.enuSell
                         e.CellStyle.BackColor = System.Drawing.Color.Tomato
 
                 End Select
@@ -309,13 +309,13 @@ Friend Class ctlHistOrders
 
             nOrdAction = CType(Me.mdvHistOrderLegs.Item(e.Row).Item("Order Action"), IOrder.enuOrderAction)
             Select Case nOrdAction
-                Case IOrder.enuOrderAction.Buy
+                Case IOrder.enuOrderAction.enuBuy
                     e.CellStyle.BackColor = ColorTranslator.FromOle(BUY_COLOR)
-                Case IOrder.enuOrderAction.BuyCover
+                Case IOrder.enuOrderAction.enuCover
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                Case IOrder.enuOrderAction.SellShort
+                Case IOrder.enuOrderAction.enuSellShort
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                Case IOrder.enuOrderAction.Sell
+                Case IOrder.enuOrderAction.enuSell
                     e.CellStyle.BackColor = System.Drawing.Color.Tomato
                 Case Else 'do nothing
             End Select
@@ -393,7 +393,7 @@ Friend Class ctlHistOrders
 
                 ' Currency and interest-rate symbols get a 0.00001 tick in RoundPrice. Every other
                 ' symbol type gets 0.0001.
-                If nSymbolType = enuSymbolType.enuCurrency Or nSymbolType = enuSymbolType.enuInterestRate Then
+                If nSymbolType = enuSymbolType.enuCurrency Or nSymbolType = enuSymbolType.enuSymbolTypeForex Then
                     e.Value = RoundPrice(dblPrice, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dblPrice, 0.0001).ToString
@@ -435,7 +435,7 @@ Friend Class ctlHistOrders
                 nSymbolType = CType(Me.mdvHistOrderLegs.Item(e.Row).Item("SymbolType"), enuSymbolType)
                 dblPrice = CDbl(Me.mdvHistOrderLegs.Item(e.Row).Item(sColumnName))
 
-                If nSymbolType = enuSymbolType.enuCurrency Or nSymbolType = enuSymbolType.enuInterestRate Then
+                If nSymbolType = enuSymbolType.enuCurrency Or nSymbolType = enuSymbolType.enuSymbolTypeForex Then
                     e.Value = RoundPrice(dblPrice, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dblPrice, 0.0001).ToString
@@ -589,8 +589,8 @@ Friend Class ctlHistOrders
 
         ' The CGrid wrappers are created after LoadGrid has applied saved settings.
         ' moGridHistOrders raises the SelectionChanged handled above.
-        moGridHistOrders = New CGrid(tdbHistOrders, CGrid.enuMultiSelect.MultiRowSimple, True)
-        moGridOrderLegs = New CGrid(tdbHistOrdersLegs, CGrid.enuMultiSelect.MultiRowSimple, True)
+        moGridHistOrders = New CGrid(tdbHistOrders, CGrid.enuMultiSelect.enuMultiSelectSimple, True)
+        moGridOrderLegs = New CGrid(tdbHistOrdersLegs, CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 
         moGridHistOrders.PageOneRow = True
         moGridOrderLegs.PageOneRow = True

@@ -467,7 +467,7 @@ Friend Class ctlHistPositions
                 nSymbolType = CType(mdvPositions.Item(e.Row)("SymbolType"), enuSymbolType)
                 sSymbol = CStr(mdvPositions.Item(e.Row)(sColumnName))
 
-                If (nSymbolType = enuSymbolType.enuOptContract) Then
+                If (nSymbolType = enuSymbolType.enuSymbolTypeOption) Then
                     e.Value = OptionContractDescriptionShort(sSymbol, True, False)
                 Else
                     e.Value = sSymbol
@@ -498,8 +498,8 @@ Friend Class ctlHistPositions
                 dValue = CDbl(mdvPositions.Item(e.Row)(sColumnName))
                 ' Options and futures get a finer rounding step (0.00001) than other symbol types
                 ' (0.0001). The transaction grid applies the same rule to its Price column.
-                If (nSymbolType = enuSymbolType.enuOpt) Or _
-                        (nSymbolType = enuSymbolType.enuFut) Then
+                If (nSymbolType = enuSymbolType.enuSymbolTypeOption) Or _
+                        (nSymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                     e.Value = RoundPrice(dValue, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dValue, 0.0001).ToString
@@ -644,7 +644,7 @@ Friend Class ctlHistPositions
 
                 nSymbolType = CType(mdvTransactions.Item(e.Row)("SymbolType"), enuSymbolType)
                 dValue = CDbl(mdvTransactions.Item(e.Row)(sColumnName))
-                If (nSymbolType = enuSymbolType.enuOpt) Or (nSymbolType = enuSymbolType.enuFut) Then
+                If (nSymbolType = enuSymbolType.enuSymbolTypeOption) Or (nSymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                     e.Value = RoundPrice(dValue, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dValue, 0.0001).ToString
@@ -898,9 +898,9 @@ Friend Class ctlHistPositions
         Call VelnoMex.CGrid.LoadGrid(oINI, tdbHistPositions, anPosColWidths)
         Call VelnoMex.CGrid.LoadGrid(oINI, tdbHPTransactions, anTransColWidths)
         moGridPositions = New CGrid(tdbHistPositions, _
-                CGrid.enuMultiSelect.gridMSNone_CC_SL, True)
+                CGrid.enuMultiSelect.enuMultiSelectNone, True)
         moGridTransactions = New CGrid(tdbHPTransactions, _
-                CGrid.enuMultiSelect.gridMSNone_CC_SL, True)
+                CGrid.enuMultiSelect.enuMultiSelectNone, True)
         moGridPositions.PageOneRow = True
         moGridTransactions.PageOneRow = True
 

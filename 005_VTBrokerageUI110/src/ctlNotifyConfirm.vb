@@ -871,10 +871,10 @@ Friend Class ctlNotifyConfirm
 		' InitGrids.
 		oIni.Dispose()
 
-		moGridOpenNotifications = New VelnoMex.CGrid(tdbOpenNotifications, VelnoMex.CGrid.enuMultiSelect.flgMultiSelect, True)
-		moGridHistNotifications = New VelnoMex.CGrid(tdbHistNotifications, VelnoMex.CGrid.enuMultiSelect.flgExtendedSelect, True)
-		moGridOpenConfirmations = New VelnoMex.CGrid(tdbOpenConfirmations, VelnoMex.CGrid.enuMultiSelect.flgMultiSelect, True)
-		moGridHistConfirmations = New VelnoMex.CGrid(tdbHistConfirmations, VelnoMex.CGrid.enuMultiSelect.flgExtendedSelect, True)
+		moGridOpenNotifications = New VelnoMex.CGrid(tdbOpenNotifications, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
+		moGridHistNotifications = New VelnoMex.CGrid(tdbHistNotifications, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectExtended, True)
+		moGridOpenConfirmations = New VelnoMex.CGrid(tdbOpenConfirmations, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
+		moGridHistConfirmations = New VelnoMex.CGrid(tdbHistConfirmations, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectExtended, True)
 
 		tdbOpenNotifications.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
 		tdbHistNotifications.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee

@@ -142,7 +142,7 @@ Friend Class ctlOpenOrders
                     ' The order event only chooses the message. An order on an account that passes
                     ' AccountTradedIntoElite is never edited from here.
                     nOrderEvent = CType(mdvOpenOrders(nRow).Item("Order Event"), IOrder.enuOrderEvent)
-                    If nOrderEvent = IOrder.enuOrderEvent.LIVE Then
+                    If nOrderEvent = IOrder.enuOrderEvent.enuOrderLive Then
                         MessageBox.Show(TL("Live orders that have been sent to Elite can't be edited." & ControlChars.NewLine & _
                                                  "You you wish to change the order, cancel this order and place a new order."), TL("Can't Edit Elite Order"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
@@ -281,13 +281,13 @@ Friend Class ctlOpenOrders
                 Select Case nOrderAction
                     ' SELL and SELL_SHORT share STOP_COLOR. Actions not listed keep the grid's
                     ' default background.
-                    Case IOrder.enuOrderAction.BUY
+                    Case IOrder.enuOrderAction.enuBuy
                         e.CellStyle.BackColor = ColorTranslator.FromOle(BUY_COLOR)
-                    Case IOrder.enuOrderAction.SELL_SHORT
+                    Case IOrder.enuOrderAction.enuSellShort
                         e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                    Case IOrder.enuOrderAction.SELL
+                    Case IOrder.enuOrderAction.enuSell
                         e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                    Case IOrder.enuOrderAction.LONG
+                    Case IOrder.enuOrderAction.enuCover
                         e.CellStyle.BackColor = Color.Tomato
                 End Select
             End If
@@ -309,13 +309,13 @@ Friend Class ctlOpenOrders
             Dim nOrderAction As IOrder.enuOrderAction
             nOrderAction = mdvOrderLegs(e.Row).Item("Order Action")
             Select Case nOrderAction
-                Case IOrder.enuOrderAction.BUY
+                Case IOrder.enuOrderAction.enuBuy
                     e.CellStyle.BackColor = ColorTranslator.FromOle(BUY_COLOR)
-                Case IOrder.enuOrderAction.SELL_SHORT
+                Case IOrder.enuOrderAction.enuSellShort
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                Case IOrder.enuOrderAction.SELL
+                Case IOrder.enuOrderAction.enuSell
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
-                Case IOrder.enuOrderAction.LONG
+                Case IOrder.enuOrderAction.enuCover
                     e.CellStyle.BackColor = Color.Tomato
             End Select
 
@@ -370,7 +370,7 @@ Friend Class ctlOpenOrders
                 nSymbolType = CType(mdvOpenOrders(e.Row).Item("SymbolType"), enuSymbolType)
                 dPrice = CDbl(mdvOpenOrders(e.Row).Item(sDataField))
                 'Price precision based on security type
-                If nSymbolType = enuSymbolType.TREASURY_BILL_NOTES Or nSymbolType = enuSymbolType.TREASURY_BOND Then
+                If nSymbolType = enuSymbolType.enuCorp Or nSymbolType = enuSymbolType.enuMuni Then
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.00001).ToString
                 Else
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.0001).ToString
@@ -401,7 +401,7 @@ Friend Class ctlOpenOrders
                 nSymbolType = CType(mdvOrderLegs(e.Row).Item("SymbolType"), enuSymbolType)
                 dPrice = CDbl(mdvOrderLegs(e.Row).Item(sDataField))
                 'Price precision based on security type
-                If nSymbolType = enuSymbolType.TREASURY_BILL_NOTES Or nSymbolType = enuSymbolType.TREASURY_BOND Then
+                If nSymbolType = enuSymbolType.enuCorp Or nSymbolType = enuSymbolType.enuMuni Then
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.00001).ToString
                 Else
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.0001).ToString
@@ -594,8 +594,8 @@ Friend Class ctlOpenOrders
         CGrid.LoadGrid(oINI, tdbOpenOrders, anWidths)
         CGrid.LoadGrid(oINI, tdbOpenOrdersLegs, anLegWidths)
 
-        moGridOpenOrders = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.ExtendedSelectRowSingleRowBkg, True)
-        moGridOrderLegs = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.ExtendedSelectRowSingleRowBkg, True)
+        moGridOpenOrders = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
+        moGridOrderLegs = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
 
         moGridOpenOrders.PageOneRow = True
         moGridOrderLegs.PageOneRow = True

@@ -632,7 +632,7 @@ Friend Class ctlOpenPositions
                 nSymbolType = CType(mdvPositions.Item(e.Row).Item("SymbolType"), enuSymbolType)
                 Dim sSymbol As String = mdvPositions.Item(e.Row).Item(sColumn)
 
-                If nSymbolType = enuSymbolType.cOption Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeOption Then
                     ' Option symbols are displayed as a short contract description. The underlying
                     ' value used for sorting and filtering stays the raw symbol.
                     e.Value = OptionContractDescriptionShort(sSymbol, True, False)
@@ -653,7 +653,7 @@ Friend Class ctlOpenPositions
                 nSymbolType = CType(mdvPositions.Item(e.Row).Item("SymbolType"), enuSymbolType)
                 nValue = CType(mdvPositions.Item(e.Row).Item(sColumn), Double)
 
-                If nSymbolType = enuSymbolType.cBond Or nSymbolType = enuSymbolType.cMutualFund Then
+                If nSymbolType = enuSymbolType.enuCorp Or nSymbolType = enuSymbolType.enuSymbolTypeFund Then
                     ' Bonds and mutual funds get a 0.00001 price step and everything else 0.0001.
                     ' The transactions grid applies the same rule to Price.
                     e.Value = COrderUtils.RoundPrice(nValue, 0.00001).ToString
@@ -805,7 +805,7 @@ Friend Class ctlOpenPositions
 
                 nSymbolType = CType(mdvTransactions.Item(e.Row).Item("SymbolType"), enuSymbolType)
                 dValue = CType(mdvTransactions.Item(e.Row).Item(sColumn), Double)
-                If nSymbolType = enuSymbolType.cBond Or nSymbolType = enuSymbolType.cMutualFund Then
+                If nSymbolType = enuSymbolType.enuCorp Or nSymbolType = enuSymbolType.enuSymbolTypeFund Then
                     e.Value = COrderUtils.RoundPrice(dValue, 0.00001).ToString
                 Else
                     e.Value = COrderUtils.RoundPrice(dValue, 0.0001).ToString
@@ -1084,9 +1084,9 @@ Friend Class ctlOpenPositions
         CGrid.LoadGrid(oINI, tdbOpenPositions, nPositionColWidths)
         CGrid.LoadGrid(oINI, tdbOPTransactions, nTransactionsColWidths)
 
-        moGridGrouping = New CGrid(tdbOPGrouping, CGrid.enuMultiSelect.eNone, True)
-        moGridPositions = New CGrid(tdbOpenPositions, CGrid.enuMultiSelect.eNone, True)
-        moGridTransactions = New CGrid(tdbOPTransactions, CGrid.enuMultiSelect.eNone, True)
+        moGridGrouping = New CGrid(tdbOPGrouping, CGrid.enuMultiSelect.enuMultiSelectNone, True)
+        moGridPositions = New CGrid(tdbOpenPositions, CGrid.enuMultiSelect.enuMultiSelectNone, True)
+        moGridTransactions = New CGrid(tdbOPTransactions, CGrid.enuMultiSelect.enuMultiSelectNone, True)
         moGridGrouping.PageOneRow = True
         moGridPositions.PageOneRow = True
         moGridTransactions.PageOneRow = True
@@ -1771,7 +1771,7 @@ Friend Class ctlOpenPositions
     ''' </summary>
     Private Function IsOptionPosition(ByVal oPosition As IPosition) As Boolean
 
-        If oPosition.SymbolType = enuSymbolType.cOption Then Return True
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then Return True
 
         Using oView As New DataView(mdtPositions)
             With oView

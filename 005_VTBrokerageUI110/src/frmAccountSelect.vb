@@ -37,7 +37,7 @@ Partial Public Class frmAccountSelect
         End Try
     End Sub
 
-    Private Sub frmCash_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+    Private Sub frmCash_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles MyBase.KeyDown
         Dim sEst As String = String.Empty
         Try
             If e.KeyCode = Keys.Enter Then

@@ -3,7 +3,7 @@ Partial Class frmAccountSetup
     Inherits ZenveLor.frmBase
 
     Friend WithEvents fraCommissions As System.Windows.Forms.GroupBox
-    Private WithEvents ctlCommissions As VelnoMex.ctlCommissions
+    Private WithEvents ctlCommissions As New VelnoMex.ctlCommissions
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 

@@ -143,11 +143,11 @@ Public Class frmAccountSetup
                     txtMaxMargin.Text = CStr(.Margin * 100)
 
                     Select Case .TaxType
-                        Case ZenveLor.IAccount.enuTaxType.eAccountTaxable
+                        Case ZenveLor.IAccount.enuTaxType.enuTaxable
                             optAccountTypeTaxable.Checked = True
-                        Case ZenveLor.IAccount.enuTaxType.eAccountTaxDeferred
+                        Case ZenveLor.IAccount.enuTaxType.enuTaxDeferred
                             optAccountTypeTaxDef.Checked = True
-                        Case ZenveLor.IAccount.enuTaxType.eAccountTaxPaper
+                        Case ZenveLor.IAccount.enuTaxType.enuPaper
                             optAccountTypePaper.Checked = True
                     End Select
 
@@ -185,15 +185,15 @@ Public Class frmAccountSetup
                 ' The three options share one group, so only one can be checked. Paper is checked
                 ' by default.
                 If optAccountTypeTaxable.Checked Then
-                    .TaxType = ZenveLor.IAccount.enuTaxType.eAccountTaxable
+                    .TaxType = ZenveLor.IAccount.enuTaxType.enuTaxable
                 End If
 
                 If optAccountTypeTaxDef.Checked Then
-                    .TaxType = ZenveLor.IAccount.enuTaxType.eAccountTaxDeferred
+                    .TaxType = ZenveLor.IAccount.enuTaxType.enuTaxDeferred
                 End If
 
                 If optAccountTypePaper.Checked Then
-                    .TaxType = ZenveLor.IAccount.enuTaxType.eAccountTaxPaper
+                    .TaxType = ZenveLor.IAccount.enuTaxType.enuPaper
                 End If
 
                 .RequireNotificationConfirmation = chkManualCheck.Checked
@@ -201,7 +201,7 @@ Public Class frmAccountSetup
                 .Commissions.SetCommissions(oCommissions)
 
                 ' The account type is always set to paper, whatever tax type is chosen.
-                .AccountType = ZenveLor.IAccount.enuAccountType.eAccountPaper
+                .AccountType = ZenveLor.IAccount.enuAccountType.enuCash
                 ' Percentage back to fraction: "50" becomes 0.5.
                 .Margin = CDbl(txtMaxMargin.Text) / 100
 

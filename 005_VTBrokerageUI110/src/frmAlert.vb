@@ -99,7 +99,7 @@ Public Class frmAlert
             ' Timer gives seconds since midnight. For example, a start of 100.0, a current value
             ' of 103.7 and a 5-second timeout give a delta of 3.7. The label then shows 5 - 3 = 2,
             ' and the window closes once the delta is strictly above 5.
-            fDelta = System.Math.Abs(Timer - mfTimer)
+            fDelta = System.Math.Abs(DateAndTime.Timer - mfTimer)
             If fDelta > mnTimeoutNumSec Then
                 Close()
             Else
@@ -157,7 +157,7 @@ Public Class frmAlert
                 ' The start time and label are set before the timer is enabled, so the first tick
                 ' measures against this call. A timeout of zero or less starts no countdown.
                 mnTimeoutNumSec = nTimeout
-                mfTimer = Timer
+                mfTimer = DateAndTime.Timer
                 lblElapsed.Text = mnTimeoutNumSec.ToString
                 lblElapsed.Visible = True
                 tmrElapsed.Enabled = True

@@ -79,13 +79,13 @@ Public Class frmBrokerManager
 
 #Region "ctl_Objects"
 
-    Private WithEvents ctlOpenOrders As ctlOpenOrders
-    Private WithEvents ctlHistOrders As ctlHistOrders
-    Private WithEvents ctlOpenPositions As ctlOpenPositions
-    Private WithEvents ctlAccounts As ctlAccounts
-    Private WithEvents ctlHistPositions As ctlHistPositions
-    Private WithEvents ctlCashTransactions As ctlCashTransactions
-    Private WithEvents ctlEquityCurve As ctlEquityCurve
+    Private WithEvents ctlOpenOrders As New ctlOpenOrders
+    Private WithEvents ctlHistOrders As New ctlHistOrders
+    Private WithEvents ctlOpenPositions As New ctlOpenPositions
+    Private WithEvents ctlAccounts As New ctlAccounts
+    Private WithEvents ctlHistPositions As New ctlHistPositions
+    Private WithEvents ctlCashTransactions As New ctlCashTransactions
+    Private WithEvents ctlEquityCurve As New ctlEquityCurve
 
 #End Region
 
@@ -494,7 +494,7 @@ Public Class frmBrokerManager
         Try
             ' Cash has no symbol to chart, so the request stops here without the busy cursor or
             ' the event.
-            If nSymbolType = ZenveLor.enuSymbolType.eCash Then
+            If nSymbolType = ZenveLor.enuSymbolType.enuCashEq Then
                 Exit Sub
             End If
 
@@ -725,7 +725,7 @@ Public Class frmBrokerManager
     ''' Account names are the keys. A name already present is not added again, and its stored number
     ''' stays as it was. The combo is then rebuilt in full so its order keeps matching mcolAccounts.
     ''' </summary>
-    Public Sub AccountAdded(ByVal oAccount As ZenveLor.IAccount)
+    Public Sub AccountAdded(ByVal oAccount As ZenveLor.IAccount) Implements ZenveLor.IAccountEventsNotify.AccountAdded
         Dim sEmail As String = String.Empty
         Dim colAccounts As New List(Of String)
 
@@ -841,7 +841,7 @@ Public Class frmBrokerManager
     ''' Unlike AccountDefaultChanged, this leaves cmbAccount alone, so it does not fire
     ''' SelectedIndexChanged or raise OnAccountChanged again.
     ''' </summary>
-    Public Sub AccountChanged(ByVal oAccount As ZenveLor.IAccount)
+    Public Sub AccountChanged(ByVal oAccount As ZenveLor.IAccount) Implements ZenveLor.IAccountEventsNotify.AccountChanged
         Dim sEmail As String = String.Empty
         Try
 
@@ -862,7 +862,7 @@ Public Class frmBrokerManager
     ''' <summary>
     ''' The host calls this once the curve requested through OnCalculateEquity is ready.
     ''' </summary>
-    Public Sub EquityCurveUpdated(ByVal oAccount As ZenveLor.IAccount)
+    Public Sub EquityCurveUpdated(ByVal oAccount As ZenveLor.IAccount) Implements ZenveLor.IAccountEventsNotify.EquityCurveUpdated
         Dim sEmail As String = String.Empty
         Try
             ctlEquityCurve.UpdateEquityCurve(oAccount)
@@ -949,9 +949,9 @@ Public Class frmBrokerManager
     End Sub
 
     ''' <summary>
-    ''' History removal comes only through this public method, not through IOrderEventsNotify.
+    ''' History removal comes through IOrderEventsNotify and this public method.
     ''' </summary>
-    Public Sub OrderHistoryRemoved(ByVal oOrder As ZenveLor.IOrder)
+    Public Sub OrderHistoryRemoved(ByVal oOrder As ZenveLor.IOrder) Implements ZenveLor.IOrderEventsNotify.OrderHistoryRemoved
         Dim sEmail As String = String.Empty
         Try
             'remove the order from the UI

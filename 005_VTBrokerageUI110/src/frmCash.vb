@@ -11,6 +11,7 @@ Public Class frmCash
     Inherits ZenveLor.frmBase
 
 #Region " Local Variables "
+    Private Const cFormName As String = "frmCash"
     ''' <summary>
     ''' Amount to restore when the Fee option is cleared. Initialize sets it, from the edited
     ''' transaction or from the computed default.
@@ -67,7 +68,7 @@ Public Class frmCash
         End Try
     End Sub
 
-    Private Sub frmCash_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmCash_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Const cProcName As String = cFormName & "|form_keydown"
         Dim sNativeStack As String = ""
 
@@ -144,9 +145,9 @@ Public Class frmCash
                 Else
                     ' Exactly one option is checked only if nTransType is one of these three
                     ' types. Otherwise no option is checked.
-                    optDeposit.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Deposit)
-                    optWithdrawal.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Withdrawal)
-                    optFee.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Fee)
+                    optDeposit.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuDeposit)
+                    optWithdrawal.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuWithdrawal)
+                    optFee.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuFee)
                 End If
 
                 mdAmount = tTransaction.dAmount
@@ -183,11 +184,11 @@ Public Class frmCash
 
             Select Case True
                 Case optDeposit.Checked
-                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Deposit
+                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuDeposit
                 Case optWithdrawal.Checked
-                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Withdrawal
+                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuWithdrawal
                 Case optFee.Checked
-                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.Fee
+                    tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuFee
             End Select
 
             tTransaction.dTransDate = CDate(txtDate.Text)

@@ -135,7 +135,7 @@ Public Class frmNewPosition
 
 	End Sub
 
-    Private Sub frmTemplate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmTemplate_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
         Dim sNatStackTrace As String = String.Empty
 
@@ -290,7 +290,7 @@ Public Class frmNewPosition
                 If moOTUtility.GetSymbolInfo(txtSymbol.Text, sCountry.ToUpper, oSymInfo) Then
                     ' These types are found in the database but are still refused. Exit Sub skips
                     ' the "not found" message below.
-                    If oSymInfo.SymbolType = ZenveLor.enuSymbolType.Composite Or oSymInfo.SymbolType = ZenveLor.enuSymbolType.CUSTOM Or oSymInfo.SymbolType = ZenveLor.enuSymbolType.EUREXFUT Then
+                    If oSymInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeComposite Or oSymInfo.SymbolType = ZenveLor.enuSymbolType.enuCustomBasket Or oSymInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeGroup Then
 
                         MsgBox(TL("Could not obtain symbol information for the symbol. " & vbNewLine & "Ensure this is not a composite chart or custom symbol of some kind."), MsgBoxStyle.Information, TL("Symbol Validation"))
                         Exit Sub
@@ -306,7 +306,7 @@ Public Class frmNewPosition
                     moPosition.PriceFactor = oSymInfo.PriceFactor
                     moPosition.Margin = oSymInfo.Margin
 
-                    If oSymInfo.SymbolType = ZenveLor.enuSymbolType.OPTION Then
+                    If oSymInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
 
                         Dim bCall As Boolean
                         Dim sUnderlyer As String
@@ -507,7 +507,7 @@ Public Class frmNewPosition
 
         CGrid.InitGrid(tdbHPTransactions)
 
-        moGridTransactions = New CGrid(tdbHPTransactions, CGrid.enuMultiSelect.Single, False)
+        moGridTransactions = New CGrid(tdbHPTransactions, CGrid.enuMultiSelect.enuMultiSelectNone, False)
         moGridTransactions.PageOneRow = True
         tdbHPTransactions.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
         tdbHPTransactions.AllowColSelect = False
@@ -520,7 +520,7 @@ Public Class frmNewPosition
         tdbHPTransactions.Splits(0).DisplayColumns("Order Action").DataColumn.NumberFormat = "FormatText Event"
         tdbHPTransactions.Splits(0).DisplayColumns("Order Type").DataColumn.NumberFormat = "FormatText Event"
         ' DJII prices show five decimals; every other symbol type shows currency.
-        If moPosition.SymbolType = ZenveLor.enuSymbolType.DJII Then
+        If moPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeIndex Then
             tdbHPTransactions.Splits(0).DisplayColumns("Price").DataColumn.NumberFormat = "0.00000"
         Else
             tdbHPTransactions.Splits(0).DisplayColumns("Price").DataColumn.NumberFormat = "Currency"
@@ -605,7 +605,7 @@ Public Class frmNewPosition
             oPosition.PriceFactor = moPosition.PriceFactor
             oPosition.Margin = moPosition.Margin
 
-            If oPosition.SymbolType = ZenveLor.enuSymbolType.OPTION Then
+            If oPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                 oPosition.OptionContract = moPosition.OptionContract
                 oPosition.UnderlyerSymbol = moPosition.UnderlyerSymbol
                 oPosition.UnderlyerCountry = moPosition.UnderlyerCountry

@@ -2,11 +2,8 @@ Imports System.Math
 Imports ZenveLor
 Imports ZenveLor.modLocalize
 Imports ZenveLor.modOTError
-Imports ZenveLor.IOrder
 Imports ZenveLor.IOrder.enuOrderType
 Imports ZenveLor.enuSymbolType
-Imports ZenveLor.IOrderSupport
-Imports ZenveLor.IPosition
 Imports ZenveLor.IPosition.TypePositionTransaction
 Imports VelnoMex.COrderUtils
 Imports VelnoMex.modUtility
@@ -92,7 +89,7 @@ Friend Class frmNewTransaction
 
     End Sub
 
-    Friend Sub Initialize(ByVal oTransaction As TypePositionTransaction, ByVal bNewTransaction As Boolean, ByVal nSymbolType As enuSymbolType)
+    Friend Sub Initialize(ByVal oTransaction As IPosition.TypePositionTransaction, ByVal bNewTransaction As Boolean, ByVal nSymbolType As enuSymbolType)
 
         Dim bRequiresPremium As Boolean
         Dim i As Integer
@@ -101,11 +98,11 @@ Friend Class frmNewTransaction
         oOrderSupport = GetBaseOrderSupport()
         oOrderSupport.GetOrderTypes(nSymbolType, manOrderTypes)
         ' The allowed actions are those supported for a stop order on this symbol type.
-        oOrderSupport.GetOrderTypeSupport(nSymbolType, enuOrderType.orderStop, manOrderActions, Nothing, Nothing, bRequiresPremium)
+        oOrderSupport.GetOrderTypeSupport(nSymbolType, IOrder.enuOrderType.enuStopMarket, manOrderActions, Nothing, Nothing, bRequiresPremium)
 
         cmbOrder.Items.Clear()
         For i = 0 To manOrderActions.Length - 1
-            If manOrderActions(i) = enuOrderAction.orderBUY Or manOrderActions(i) = enuOrderAction.orderSELL Then
+            If manOrderActions(i) = IOrder.enuOrderAction.enuBuy Or manOrderActions(i) = IOrder.enuOrderAction.enuSell Then
                 cmbOrder.Items.Add(OrderActionToString(manOrderActions(i)))
             End If
         Next i
@@ -118,15 +115,15 @@ Friend Class frmNewTransaction
         If Not bNewTransaction Then
             txtDate.Text = oTransaction.dTransDate
             ' FX prices show 5 decimals and all others show 2.
-            txtPrice.Text = FormatNumber(oTransaction.dPrice, TIIf(nSymbolType = enuSymbolType.FX, 5, 2))
+            txtPrice.Text = FormatNumber(oTransaction.dPrice, TIIf(nSymbolType = enuSymbolType.enuSymbolTypeForex, 5, 2))
             ' The box shows only the size, because GetValues takes the sign from the chosen order
             ' action.
             txtQuantity.Text = Abs(oTransaction.fQuantity).ToString()
             txtCommission.Text = FormatNumber(oTransaction.dCommission, 2)
 
             ' The order box lists only buy and sell, so close is shown as sell and cover as buy.
-            If oTransaction.nOrderAction = enuOrderAction.orderCLOSE Then oTransaction.nOrderAction = enuOrderAction.orderSELL
-            If oTransaction.nOrderAction = enuOrderAction.orderCOVER Then oTransaction.nOrderAction = enuOrderAction.orderBUY
+            If oTransaction.nOrderAction = IOrder.enuOrderAction.enuSellShort Then oTransaction.nOrderAction = IOrder.enuOrderAction.enuSell
+            If oTransaction.nOrderAction = IOrder.enuOrderAction.enuCover Then oTransaction.nOrderAction = IOrder.enuOrderAction.enuBuy
 
             cmbOrder.SelectedItem = OrderActionToString(oTransaction.nOrderAction)
             cmbType.SelectedItem = OrderTypeToString(oTransaction.nOrderType)
@@ -141,7 +138,7 @@ Friend Class frmNewTransaction
 
     End Sub
 
-    Friend Sub GetValues(ByVal oPosition As IPosition, ByVal oOTUtility As IOTUtility, ByVal oDataManager As IDataManager, ByRef oTransaction As TypePositionTransaction)
+    Friend Sub GetValues(ByVal oPosition As IPosition, ByVal oOTUtility As IOTUtility, ByVal oDataManager As IDataManager, ByRef oTransaction As IPosition.TypePositionTransaction)
 
         ' Call this only after ValidateInput has passed, because these conversions throw on text
         ' it would reject.
@@ -151,17 +148,17 @@ Friend Class frmNewTransaction
 
         ' Quantity carries the sign: buy and close are stored positive, sell and cover negative.
         Select Case oTransaction.nOrderAction
-            Case enuOrderAction.orderBUY, enuOrderAction.orderCLOSE
+            Case IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort
                 oTransaction.fQuantity = CSng(txtQuantity.Text)
-            Case enuOrderAction.orderSELL, enuOrderAction.orderCOVER
+            Case IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover
                 oTransaction.fQuantity = -CSng(txtQuantity.Text)
         End Select
 
         oTransaction.dPrice = CDbl(txtPrice.Text)
         oTransaction.dCommission = CDbl(txtCommission.Text)
 
-        If oPosition.SymbolType = enuSymbolType.Futures OrElse oPosition.SymbolType = enuSymbolType.FX _
-                OrElse oPosition.SymbolType = enuSymbolType.Option Then
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex _
+                OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             ' The signed quantity is passed negated, so a buy of 100 goes in as -100.
             oTransaction.dAmount = SyvaNo.modCalculations.CalcMarginBasedOpenPL(oPosition, oTransaction.dPrice, -oTransaction.fQuantity, oOTUtility, oDataManager)
         Else

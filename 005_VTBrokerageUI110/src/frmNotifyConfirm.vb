@@ -36,7 +36,7 @@ Public Class frmNotifyConfirm
     Public Delegate Sub OnNotificationAcknowledgedEventHandler(ByVal oNotification As IOrderNotification)
     Public Event OnNotificationAcknowledged As OnNotificationAcknowledgedEventHandler
 
-    Private WithEvents ctlNotifyConfirm As ctlNotifyConfirm
+    Private WithEvents ctlNotifyConfirm As New ctlNotifyConfirm
     Private mbShutdown As Boolean
     ''' <summary>
     ''' Integer handle taken from Handle.ToInt32. It stays 0 until Initialize sets it.

@@ -55,7 +55,7 @@ Public Class frmOrderConfirm
         End Try
     End Sub
 
-    Private Sub frmOrderConfirm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmOrderConfirm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Dim sStackTrace As String = String.Empty
         Try
             If e.KeyCode = Keys.Enter Then

@@ -72,7 +72,7 @@ Public Class frmOrderSetup
 
     End Sub
 
-    Private Sub frmAccountSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmAccountSetup_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
 
 
         Dim sStackTrace As String = String.Empty
@@ -106,23 +106,23 @@ Public Class frmOrderSetup
             ' price boxes as they are.
             Select Case manOrderTypes(cmbType.SelectedIndex)
 
-                Case ZenveLor.IOrder.enuOrderType.Limit
+                Case ZenveLor.IOrder.enuOrderType.enuLimit
                     txtLimitPrice.Enabled = True
                     txtStopPrice.Text = ""
                     txtStopPrice.Enabled = False
 
-                Case ZenveLor.IOrder.enuOrderType.Market, ZenveLor.IOrder.enuOrderType.CancelAll, ZenveLor.IOrder.enuOrderType.CancelReplace, ZenveLor.IOrder.enuOrderType.MarketToLimit
+                Case ZenveLor.IOrder.enuOrderType.enuMarket, ZenveLor.IOrder.enuOrderType.enuCancelAll, ZenveLor.IOrder.enuOrderType.enuCancelReplace, ZenveLor.IOrder.enuOrderType.enuMarketToLimit
 
                     txtLimitPrice.Text = ""
                     txtLimitPrice.Enabled = False
                     txtStopPrice.Text = ""
                     txtStopPrice.Enabled = False
 
-                Case ZenveLor.IOrder.enuOrderType.StopLimit
+                Case ZenveLor.IOrder.enuOrderType.enuStopLimit
                     txtLimitPrice.Enabled = True
                     txtStopPrice.Enabled = True
 
-                Case ZenveLor.IOrder.enuOrderType.Stop
+                Case ZenveLor.IOrder.enuOrderType.enuStopMarket
                     txtLimitPrice.Text = ""
                     txtLimitPrice.Enabled = False
                     txtStopPrice.Enabled = True
@@ -166,10 +166,10 @@ Public Class frmOrderSetup
 
             'Load the order types here
             Dim aobjSympolOrderTypes() As ZenveLor.IOrder.enuOrderType
-            oOrderSupport.GetOrderTypes(ZenveLor.enuSymbolType.Stock, aobjSympolOrderTypes)
+            oOrderSupport.GetOrderTypes(ZenveLor.enuSymbolType.enuSymbolTypeStock, aobjSympolOrderTypes)
 
             Dim b As Boolean
-            oOrderSupport.GetOrderTypeSupport(ZenveLor.enuSymbolType.Stock, ZenveLor.IOrder.enuOrderType.Market, manOrderActions, masOrderRoutes, manOrderTIFs, b)
+            oOrderSupport.GetOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuMarket, manOrderActions, masOrderRoutes, manOrderTIFs, b)
             Dim i As Integer
             Dim nIndex As Integer
             ' Size for every type, copy all but MarketToLimit, then shrink to the kept count. For
@@ -177,7 +177,7 @@ Public Class frmOrderSetup
             ' becomes -1, which gives an empty array.
             ReDim Preserve manOrderTypes(aobjSympolOrderTypes.Length - 1)
             For i = 0 To aobjSympolOrderTypes.Length - 1
-                If aobjSympolOrderTypes(i) <> ZenveLor.IOrder.enuOrderType.MarketToLimit Then
+                If aobjSympolOrderTypes(i) <> ZenveLor.IOrder.enuOrderType.enuMarketToLimit Then
                     manOrderTypes(nIndex) = aobjSympolOrderTypes(i)
                     nIndex += 1
                 End If
@@ -262,8 +262,8 @@ Public Class frmOrderSetup
                 ' IndexOf gives -1 when the value is absent, which leaves that combo with no
                 ' selection.
                 cmbOrderRoutes.SelectedIndex = System.Array.IndexOf(masOrderRoutes, oOrderSupport.DefaultRoute)
-                cmbType.SelectedIndex = System.Array.IndexOf(manOrderTypes, ZenveLor.IOrder.enuOrderType.Market)
-                cmbTime.SelectedIndex = System.Array.IndexOf(manOrderTIFs, ZenveLor.IOrder.enuTimeInForce.Day)
+                cmbType.SelectedIndex = System.Array.IndexOf(manOrderTypes, ZenveLor.IOrder.enuOrderType.enuMarket)
+                cmbTime.SelectedIndex = System.Array.IndexOf(manOrderTIFs, ZenveLor.IOrder.enuTimeInForce.enuDay)
 
             End If
 

@@ -82,4 +82,53 @@ Public MustInherit Class CLibraryBase
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The error state of the library (the program's one error log), which the voting engine asks
+    ''' each library it creates for.
+    ''' </summary>
+    Public Function ErrorOccurred() As Boolean
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Return modOTError.ErrorOccurred()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Function
+
+    Public Sub ResetError()
+        Dim sNativeInfo As String = String.Empty
+        Try
+            modOTError.ResetError()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    Public Sub TestErrorHandling(ByVal bErrorHasBeenSolved As Boolean)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), Me.GetType().Name & ".TestErrorHandling", "Testing error handling")
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    Public Sub AddFilterException(ByVal sExceptionTypeName As String)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            modOTError.AddFilterException(sExceptionTypeName)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    Public Sub AddFilterException(ByVal sExceptionTypeName As String, ByVal nErrorNr As Integer)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
 End Class

@@ -920,7 +920,7 @@ Public MustInherit Class CPlottableBase
         End Get
     End Property
 
-    Public ReadOnly Property Name() As String
+    Public ReadOnly Property Name() As String Implements IZalviRo.Name
         Get
             Dim sCatch As String = String.Empty
             Try

@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 Imports System.Collections
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.InteropServices
 Imports VTStrategyUtility
 Imports OmniTrader110

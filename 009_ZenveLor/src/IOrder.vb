@@ -75,6 +75,10 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        ' Market-to-limit, and the two cancel requests of the order dialog (005 frmOrderSetup).
+        enuMarketToLimit
+        enuCancelAll
+        enuCancelReplace
     End Enum
 
     ''' <summary>
@@ -124,6 +128,10 @@ Public Interface IOrder
         enuOrderSubmitted
         enuOrderPendingCancel
         enuOrderExpired
+        ' The alert events that the history grid shows without an action colour (005 ctlHistOrders).
+        enuOrderAsOfClosePrice
+        enuOrderCloseAlertExceeded
+        enuOrderPriceAlertExceeded
     End Enum
     ''' <summary>
     ''' enuAboveClose is 0, so an unset offset direction reads as enuAboveClose.

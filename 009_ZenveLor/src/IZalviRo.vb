@@ -9,6 +9,7 @@ Public Interface IZalviRo
     ReadOnly Property Cloud() As Boolean
     ReadOnly Property Heatmap() As Boolean
     Property Enabled() As Boolean
+    ReadOnly Property Name() As String
     ReadOnly Property ShortName() As String
     ReadOnly Property Abbreviation() As String
     ReadOnly Property Description() As String

@@ -7,6 +7,7 @@ Public Enum enuKeyMasks
     ''' <summary>
     ''' Each mask is a distinct bit, so masks combine with Or: Shift plus Ctrl is 3.
     ''' </summary>
+    enuNoMask = 0 'no key held (010's controls test clicks for it)
     enuShiftMask = 1
     enuCtrlMask = 2
     enuAltMask = 4

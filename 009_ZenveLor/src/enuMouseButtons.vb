@@ -10,6 +10,7 @@ Public Enum enuMouseButtons
     ''' <summary>
     ''' Each button is a distinct bit, so buttons combine with Or: left plus right is 3.
     ''' </summary>
+    enuNoButton = 0 'no button held (010's controls test mouse moves for it)
     enuLeftButton = 1
     enuRightButton = 2
     enuMiddleButton = 4

@@ -40,4 +40,8 @@ Public Enum enuSymbolType
    enuOmniScan
    enuOmniVest
    enuSnapshot
+   ' Options on futures and contracts for difference, which the brokerage model values on a
+   ' margin basis (034 CPositionManager, CBrokerUtils).
+   enuSymbolTypeFutureOption
+   enuSymbolTypeCFD
 End Enum

@@ -8,6 +8,21 @@ Option Explicit On
 Public Class frmBase
     Inherits System.Windows.Forms.Form
 
+    ''' <summary>
+    ''' A strategy block's settings dialog shown for a block that may not be changed: the dialog
+    ''' shows the settings and keeps them.
+    ''' </summary>
+    Protected mbBlockReadOnly As Boolean
+
+    Public Property BlockReadOnly() As Boolean
+        Get
+            Return mbBlockReadOnly
+        End Get
+        Set(ByVal bValue As Boolean)
+            mbBlockReadOnly = bValue
+        End Set
+    End Property
+
     Protected Overridable Sub InitializeNSComponents()
     End Sub
 

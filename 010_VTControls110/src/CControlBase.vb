@@ -106,7 +106,7 @@ Public MustInherit Class CControlBase
 
         ' Every control starts with its own 8-point, non-bold MS Sans Serif font object, so moFont
         ' is not Nothing before a caller sets Font.
-        moFont = New stdole.StdFontClass
+        moFont = New OleAut.StdFont
         moFont.Name = "MS Sans Serif"
         moFont.Size = CDec(8)
         moFont.Bold = False

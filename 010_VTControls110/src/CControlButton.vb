@@ -12,6 +12,10 @@ Imports VTControls110.modMain
 Public Class CControlButton
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsButton, IVTControls.enuTextureID.enuTextureButtonPlain)
+    End Sub
+
     ''' <summary>
     ''' This is raised only from MouseUp.
     ''' </summary>
@@ -230,9 +234,9 @@ Public Class CControlButton
                     mfWidth - 2 * oTex.nBorderWidth, mfHeight - 2 * oTex.nBorderHeight)
 
             If oTex.bCaptionUsesBorder Then
-                moPicture.Text(msCaption, fX + oTex.nBorderWidth, fY, mfWidth - oTex.nBorderWidth, mfHeight, nForeColor, moFont, enuTextFormat.enuTextCentered Or enuTextFormat.enuTextVCentered Or enuTextFormat.enuTextWordWrap)
+                moPicture.Text(msCaption, fX + oTex.nBorderWidth, fY, mfWidth - oTex.nBorderWidth, mfHeight, nForeColor, moFont, enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatWordBreak)
             Else
-                moPicture.Text(msCaption, fX + 2, fY, mfWidth - 4, mfHeight, nForeColor, moFont, enuTextFormat.enuTextCentered Or enuTextFormat.enuTextVCentered Or enuTextFormat.enuTextWordWrap)
+                moPicture.Text(msCaption, fX + 2, fY, mfWidth - 4, mfHeight, nForeColor, moFont, enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatWordBreak)
             End If
 
             oTex = Nothing
@@ -290,9 +294,9 @@ Public Class CControlButton
         Else
             ' Tooltips get their buffer at tooltip depth so they stack above ordinary controls.
             If mnStyle = IVTControls.enuTextureID.enuTextureToolTip Then
-                mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZTooltip, "Button")
+                mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFrontFront, "Button")
             Else
-                mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZControls, "Button")
+                mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, "Button")
             End If
             mlTexture = moPicture.LoadTexture(modMain.gsTexturePath, 256, &HFFFF00FF)
         End If
@@ -323,7 +327,7 @@ Public Class CControlButton
             ' Each factor is 0 or 1, so the product is non-zero only when all of them hold. The
             ' press must be inside, visible, not a tooltip, the left button, and with no modifier
             ' keys.
-            If nMouseOver * TIIfB(mbVisible, 1, 0) * TIIfB(Not (mnStyle = IVTControls.enuTextureID.enuTextureToolTip), 1, 0) * TIIfB(nButton = enuMouseButtons.enuLeftButton, 1, 0) * TIIfB(nShift = 0, 1, 0) Then
+            If nMouseOver * TIIf(mbVisible, 1, 0) * TIIf(Not (mnStyle = IVTControls.enuTextureID.enuTextureToolTip), 1, 0) * TIIf(nButton = enuMouseButtons.enuLeftButton, 1, 0) * TIIf(nShift = 0, 1, 0) Then
                 mbClicked = True
                 SetDirty("IOTGraph_MouseDown")
                 mbMouseOver = True

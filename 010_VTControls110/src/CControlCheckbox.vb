@@ -2,11 +2,15 @@ Option Explicit On
 
 Imports System.Windows.Forms
 Imports ZenveLor
-Imports VTControls110.IVTControls
+Imports enuTextureID = VTControls110.IVTControls.enuTextureID
 
 <ComClass("47FEEB9E-7C84-4502-8A0A-25CDED13DC2E", "F7EDCEAB-472E-44C3-A054-66C7ACA14398", "C1406825-AC99-4BD0-951E-5284F554B257")> _
 Partial Public Class CControlCheckbox
 	Inherits CControlBase
+
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsCheckbox, IVTControls.enuTextureID.enuTextureCheckBox)
+    End Sub
 
 #Region " Events / Properties / Interfaces "
 
@@ -106,7 +110,7 @@ Partial Public Class CControlCheckbox
 				If Len(Trim(msCaption)) > 0 Then
 					' The caption starts 3 units right of the box, and its text is centered
 					' vertically over the full control height.
-					moPicture.Text(msCaption, fX + gaoTexture(mnStyle).nWidth + 3!, fY, mfWidth, mfHeight, mlForeColor, moFont, enuTextFormat.eTextFormhGLeft Or enuTextFormat.eTextFormVCenter)
+					moPicture.Text(msCaption, fX + gaoTexture(mnStyle).nWidth + 3!, fY, mfWidth, mfHeight, mlForeColor, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatVCenter)
 				End If
 			End With
 
@@ -164,9 +168,9 @@ Partial Public Class CControlCheckbox
 				If .bCaptionUsesBorder Then
 					' Clearing bits 24 to 30 dims a disabled caption, e.g. a top byte of &HFF
 					' becomes &H80.
-					moPicture.Text(msCaption, fX + .nBorderWidth, fY, mfWidth - .nBorderWidth, mfHeight, IIf(mbEnabled, mlForeColor, (mlForeColor And Not &H7F000000)), moFont, enuTextFormat.eTextFormhGLeft Or enuTextFormat.eTextFormVCenter Or enuTextFormat.eTextFormNoWrap)
+					moPicture.Text(msCaption, fX + .nBorderWidth, fY, mfWidth - .nBorderWidth, mfHeight, IIf(mbEnabled, mlForeColor, (mlForeColor And Not &H7F000000)), moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine)
 				Else
-					moPicture.Text(msCaption, fX + 2!, fY, mfWidth - 4!, mfHeight, IIf(mbEnabled, mlForeColor, (mlForeColor And Not &H7F000000)), moFont, enuTextFormat.eTextFormhGLeft Or enuTextFormat.eTextFormVCenter Or enuTextFormat.eTextFormNoWrap)
+					moPicture.Text(msCaption, fX + 2!, fY, mfWidth - 4!, mfHeight, IIf(mbEnabled, mlForeColor, (mlForeColor And Not &H7F000000)), moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine)
 				End If
 			End With
 
@@ -205,7 +209,7 @@ Partial Public Class CControlCheckbox
 		moPicture = oPicture
 
 		'create buffer for caching image
-		mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderUIElements, msName)
+		mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
 		mlTexture = moPicture.LoadTexture(gsTexturePath, 256S, &HFFFF00FF)
 	End Sub
 
@@ -252,7 +256,7 @@ Partial Public Class CControlCheckbox
 			MouseMove = True
 			' The tooltip appears after 3 seconds of hovering since the last reset of
 			' mdTooltipTime. Once shown, it follows the cursor on each move.
-			If nButton = enuMouseButtons.eMouseNone And Not mbTooltip And Now.Subtract(mdTooltipTime).TotalSeconds >= 3 Then
+			If nButton = enuMouseButtons.enuNoButton And Not mbTooltip And Now.Subtract(mdTooltipTime).TotalSeconds >= 3 Then
 				mbTooltip = True
 				moClient.ShowToolTip(msToolTip, fX, fY)
 			ElseIf mbTooltip Then

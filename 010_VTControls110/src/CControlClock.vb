@@ -9,6 +9,10 @@ Imports VelnoMex
 Public Class CControlClock
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsClock, IVTControls.enuTextureID.enuTextureVolume)
+    End Sub
+
 #Region "API-Deklarationen"
 
     ' Keine
@@ -401,12 +405,12 @@ Error_Handler:
                     If mbMouseOver = True Then Call DrawSimpleButton(False, fX + nAlarmButtonXPos - 2, fY + fPercent - 16, 19, 14, TIIf(mbBlink = True, &HFFFFFF00, &HFFA0A0A0))
                     ' The text blinks yellow only while the pointer is away. With the pointer over
                     ' it, the button background blinks instead.
-                    moPicture.Text(TL("OK"), fX + nAlarmButtonXPos - 1, fY + fPercent - 15, 18, 14, IIf((mbBlink = True) = True And (mbMouseOver = False), &HFFFFFF00, &HFF000000), moFont, vtTextFormatHCenter + vtTextFormatVCenter)
+                    moPicture.Text(TL("OK"), fX + nAlarmButtonXPos - 1, fY + fPercent - 15, 18, 14, IIf((mbBlink = True) = True And (mbMouseOver = False), &HFFFFFF00, &HFF000000), moFont, enuTextFormat.enuTextFormatHCenter + enuTextFormat.enuTextFormatVCenter)
                 End If
             End If
 
             If Len(msCaption) > 0 Then
-                moPicture.Text(TL(sCaption), fX, fY + fPercent, mfWidth, 14, &HFF000000, moFont, vtTextFormatHCenter + vtTextFormatVCenter)
+                moPicture.Text(TL(sCaption), fX, fY + fPercent, mfWidth, 14, &HFF000000, moFont, enuTextFormat.enuTextFormatHCenter + enuTextFormat.enuTextFormatVCenter)
             End If
 
 
@@ -495,7 +499,7 @@ Error_Handler:
     End Sub
     Friend Overrides Sub Initialize(ByVal oPicture As IOTPicture)
         moPicture = oPicture
-        MlBuffer = moPicture.CreateBuffer(Me, vtZOrderControl, msName)
+        MlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
         MlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
     End Sub
 
@@ -511,7 +515,7 @@ Error_Handler:
         If (fX >= (mfX + fOriX)) And (fX <= (mfX + fOriX + mfWidth)) And (fY >= (mfY + fOriY)) And (fY <= (mfY + fOriY + mfHeight)) And mbEnabled And mbVisible Then
 
             ' Only a plain left press starts drag and drop.
-            If (nButton = vbLeftButton) And (nShift = 0) Then moClient.DragDropStart(msName)
+            If (nButton = enuMouseButtons.enuLeftButton) And (nShift = 0) Then moClient.DragDropStart(msName)
             ' Reset on each press. While it is True, MouseUp does not report the click to the
             ' client.
             mbDropped = False
@@ -545,7 +549,7 @@ Error_Handler:
 
             ' The tooltip appears after 3 seconds over the control with no button held. Once
             ' shown, it is re-shown on each move so it follows the pointer.
-            If nButton = vbNone And mbTooltip = False And Now().Subtract(mdTooltipTime).TotalSeconds >= 3 Then
+            If nButton = enuMouseButtons.enuNoButton And mbTooltip = False And Now().Subtract(mdTooltipTime).TotalSeconds >= 3 Then
                 mbTooltip = True
                 moClient.ShowToolTip(msToolTip, fX, fY)
             ElseIf mbTooltip = True Then
@@ -584,7 +588,7 @@ Error_Handler:
 
             ' Non-left or modified releases go to the client with cancel False and skip both
             ' buttons.
-            If (nButton <> vbLeftButton) Or (nShift <> 0) Then
+            If (nButton <> enuMouseButtons.enuLeftButton) Or (nShift <> 0) Then
                 moClient.SetClickedClock(nButton, nShift, msName, mbAlertActive, mbAlertsEnabled, mbAlertsVisible, False)
             Else
 

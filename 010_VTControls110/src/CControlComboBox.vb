@@ -11,6 +11,10 @@ Imports ZenveLor
 <ComClass("7B000DC5-7FB3-437A-88D0-6987A2E34BD7", "82063A5A-15C0-439C-B656-80BB3CBA76B4", "48748401-D249-487D-9B46-8BE52151487D")> Public Class CControlComboBox
 	Inherits VTControls110.CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsComboBox, IVTControls.enuTextureID.enuTextureComboBox)
+    End Sub
+
     '------------------------------------------------
     ' Declare all events.
     '------------------------------------------------
@@ -191,7 +195,7 @@ Imports ZenveLor
             ' Use doublebuffering to avoid screen flicker.
             ' Step 1 is enable the buffer.
             '--------------------------------------------------
-            moPicture.EnableBuffer(mlBuffer, True)
+            moPicture.EnableBuffer(mlBuffer, True, 0)
             '--------------------------------------------------
             ' Step 2 is clear the control.
             '--------------------------------------------------
@@ -230,12 +234,12 @@ Imports ZenveLor
             moPicture.Texture(mlTexture, mlBackColor, oSquare.fTU3 + 1 / oSquare.nBitmapSize, oSquare.fTV1, oSquare.fTU3 + (oSquare.nWidth + 1) / oSquare.nBitmapSize, oSquare.fTV4, fImageOffsetX, fImageOffsetY, fX + fWidth, fY, oSquare.nWidth, oSquare.nHeight)
 
             Select Case mnAlignment
-                Case IVTControls.enuAlignment.eaLeft
-                    nAlignment = enuTextFormat.etfVCenter
-                Case IVTControls.enuAlignment.eaRight
-                    nAlignment = enuTextFormat.etfRight Or enuTextFormat.etfVCenter
-                Case IVTControls.enuAlignment.eaCenter
-                    nAlignment = enuTextFormat.etfHCenter Or enuTextFormat.etfVCenter
+                Case IVTControls.enuAlignment.vbLeftJustify
+                    nAlignment = enuTextFormat.enuTextFormatVCenter
+                Case IVTControls.enuAlignment.vbRightJustify
+                    nAlignment = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatVCenter
+                Case IVTControls.enuAlignment.vbCenter
+                    nAlignment = enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter
             End Select
 
 
@@ -288,7 +292,7 @@ Imports ZenveLor
         '--------------------------------------------------
         ' Disable doublebuffering then.
         '--------------------------------------------------
-        moPicture.EnableBuffer(vbEmpty)
+        moPicture.EnableBuffer(0, True, 0)
 
         ' This is cleared after every paint, including when nothing was redrawn.
         mbDirty = False
@@ -329,9 +333,9 @@ Imports ZenveLor
         '--------------------------------------------------
         ' Create the working buffer for separate layer 
         '--------------------------------------------------
-        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.zoSubLayer_L1, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
         ' The open list gets its own buffer on a higher sub-layer than the box.
-        mlBufferDropDown = moPicture.CreateBuffer(Me, enuZOrder.zoSubLayer_L2, msName)
+        mlBufferDropDown = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFrontFront, msName)
 
         mlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
     End Sub

@@ -6,6 +6,10 @@ Imports ZenveLor.modOTError
 
 <ComClass("FD89F3F0-D344-478F-85E9-3F2A2A48353D", "025557D1-1E49-47D0-82C6-1777EF4140A7", "616BAC13-B265-4AE3-9221-ED8A31F1B480")> Public Class CControlDisplayColors
 	Inherits CControlBase
+
+	Public Sub New()
+		MyBase.New(IVTControls.enuControlTypes.enuControlsDisplayColors, IVTControls.enuTextureID.enuTextureWhiteSquare)
+	End Sub
 	
 	Public Event Click()
 	

@@ -323,10 +323,10 @@ Partial Public Class CControlFrame
         ' draw the header section
         ' -----------------------------------------------------------------------------------------------------------------------------
     
-        moPicture.Line(enuLineFlags.enuLineBF, fX, fY, fX + mfWidth, fY + nWidth + 1, &HFF6A3010)
+        moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + nWidth + 1, &HFF6A3010)
 
         ' draw the text
-        moPicture.Text(msCaption, fX + 4, fY + 1, mfWidth - 3 * (nHeight + 2), nWidth, &HFFFFFFFF, moFont, enuTextFormat.enuLeft)
+        moPicture.Text(msCaption, fX + 4, fY + 1, mfWidth - 3 * (nHeight + 2), nWidth, &HFFFFFFFF, moFont, enuTextFormat.enuTextFormatLeft)
 
         ' Slots counted from the right edge: minimize at mfWidth - 36, restore or maximize at
         ' mfWidth - 24, and close at mfWidth - 12 (see WithinCloseArea).
@@ -350,12 +350,12 @@ Partial Public Class CControlFrame
             nX2 = nX1 + fControlWidth
             nY1 = fY + 2
             nY2 = nY1 + fControlHeight
-            moPicture.Line(enuLineFlags.enuLineBF, nX1, nY1, nX2, nY2, &HFF808080)
+            moPicture.Line(enuLineFlags.BF, nX1, nY1, nX2, nY2, &HFF808080)
             ' border
-            moPicture.Line(enuLineFlags.enuLineB, nX1, nY1, nX2, nY2, &HFF000000)
+            moPicture.Line(enuLineFlags.B, nX1, nY1, nX2, nY2, &HFF000000)
         
             ' period, centered on the bottom of the button
-            moPicture.Line(enuLineFlags.enuLine, nX1 + 2, nY2 - 2, nX2 - 2, nY2 - 2, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX1 + 2, nY2 - 2, nX2 - 2, nY2 - 2, &HFF000000)
         End If
     End Sub
     
@@ -373,29 +373,29 @@ Partial Public Class CControlFrame
             nX2 = nX1 + fControlWidth
             nY1 = fY + 2
             nY2 = nY1 + fControlHeight
-            moPicture.Line(enuLineFlags.enuLineBF, nX1, nY1, nX2, nY2, &HFF808080)
+            moPicture.Line(enuLineFlags.BF, nX1, nY1, nX2, nY2, &HFF808080)
             ' border
-            moPicture.Line(enuLineFlags.enuLineB, nX1, nY1, nX2, nY2, &HFF000000)
+            moPicture.Line(enuLineFlags.B, nX1, nY1, nX2, nY2, &HFF000000)
         
             ' double window, upper right
-            moPicture.Line(enuLineFlags.enuLineBF, nX1 + 4, nY1 + 2, nX2 - 1, nY2 - 4, &HFFE0E0E0)
+            moPicture.Line(enuLineFlags.BF, nX1 + 4, nY1 + 2, nX2 - 1, nY2 - 4, &HFFE0E0E0)
             ' *drawn by parent
             ' FRONT double window, border
             ' Right side
-            moPicture.Line(enuLineFlags.enuLine, nX2 - 1, nY1 + 2, nX2 - 1, nY2 - 4, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX2 - 1, nY1 + 2, nX2 - 1, nY2 - 4, &HFF000000)
             ' bottom
-            moPicture.Line(enuLineFlags.enuLine, nX1 + 4, nY1 + 2, nX1 + 4, nY1 + 4, &HFF000000)
-            moPicture.Line(enuLineFlags.enuLine, nX2 - 3, nY2 - 4, nX2 - 1, nY2 - 4, &HFF000000)
-            moPicture.Line(enuLineFlags.enuLine, nX1 + 4, nY1 + 1, nX2 - 1, nY1 + 1, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX1 + 4, nY1 + 2, nX1 + 4, nY1 + 4, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX2 - 3, nY2 - 4, nX2 - 1, nY2 - 4, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX1 + 4, nY1 + 1, nX2 - 1, nY1 + 1, &HFF000000)
             
             ' double window, lower left
-            moPicture.Line(enuLineFlags.enuLineBF, nX1 + 2, nY1 + 4, nX2 - 3, nY2 - 2, &HFFE0E0E0)
+            moPicture.Line(enuLineFlags.BF, nX1 + 2, nY1 + 4, nX2 - 3, nY2 - 2, &HFFE0E0E0)
             ' *drawn by parent
             ' FRONT double window, border
             ' left side
-            moPicture.Line(enuLineFlags.enuLineB, nX1 + 2, nY1 + 4, nX2 - 3, nY2 - 2, &HFF000000)
+            moPicture.Line(enuLineFlags.B, nX1 + 2, nY1 + 4, nX2 - 3, nY2 - 2, &HFF000000)
             ' top
-            moPicture.Line(enuLineFlags.enuLine, nX1 + 2, nY1 + 3, nX2 - 3, nY1 + 3, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX1 + 2, nY1 + 3, nX2 - 3, nY1 + 3, &HFF000000)
             
         End If
         
@@ -413,14 +413,14 @@ Partial Public Class CControlFrame
             nX2 = nX1 + fControlWidth
             nY1 = fY + 2
             nY2 = nY1 + fControlHeight
-            moPicture.Line(enuLineFlags.enuLineBF, nX1, nY1, nX2, nY2, &HFF808080)
+            moPicture.Line(enuLineFlags.BF, nX1, nY1, nX2, nY2, &HFF808080)
             ' border
-            moPicture.Line(enuLineFlags.enuLineB, nX1, nY1, nX2, nY2, &HFF000000)
+            moPicture.Line(enuLineFlags.B, nX1, nY1, nX2, nY2, &HFF000000)
         
             ' window, back
-            moPicture.Line(enuLineFlags.enuLineBF, nX1 + 2, nY1 + 2.5, nX2 - 2, nY2 - 2, &HFFE0E0E0)
-            moPicture.Line(enuLineFlags.enuLineB, nX1 + 2, nY1 + 2.5, nX2 - 2, nY2 - 2, &HFF000000)
-            moPicture.Line(enuLineFlags.enuLine, nX1 + 2, nY1 + 1.5, nX2 - 2, nY1 + 1.5, &HFF000000)
+            moPicture.Line(enuLineFlags.BF, nX1 + 2, nY1 + 2.5, nX2 - 2, nY2 - 2, &HFFE0E0E0)
+            moPicture.Line(enuLineFlags.B, nX1 + 2, nY1 + 2.5, nX2 - 2, nY2 - 2, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, nX1 + 2, nY1 + 1.5, nX2 - 2, nY1 + 1.5, &HFF000000)
         End If
         
     End Sub
@@ -508,8 +508,8 @@ Partial Public Class CControlFrame
     
                 End With
             Else
-                moPicture.Line(enuLineFlags.enuLineBF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
-                moPicture.Line(enuLineFlags.enuLineB, fX, fY, fX + mfWidth, fY + mfHeight, mlForeColor)
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
+                moPicture.Line(enuLineFlags.B, fX, fY, fX + mfWidth, fY + mfHeight, mlForeColor)
             End If
             
             ' draw the header and buttons
@@ -633,7 +633,7 @@ Partial Public Class CControlFrame
         Dim oControl As IOTGraph
             
         Me.moPicture = oPicture
-        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderNone, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, msName)
         mlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
 
         For Each oControl In mcolControls

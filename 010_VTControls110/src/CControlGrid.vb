@@ -1652,8 +1652,8 @@ NextColumn:
 
                 End If
 
-                moPicture.Line(enuDrawingMode.vbsolidcopy, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
-                moPicture.Line(enuDrawingMode.vbInvert, fX, fY, fX + mfGridWidth, fY + mfGridHeight, &HFF000000)
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
+                moPicture.Line(enuLineFlags.B, fX, fY, fX + mfGridWidth, fY + mfGridHeight, &HFF000000)
             End If
 
             mbDirty = False
@@ -1860,19 +1860,19 @@ NextColumn:
         Select Case nAlign
 
             Case IVTControls.enuAlignment.vbLeftJustify
-                nFlags = enuTextFormat.vbLeft Or enuTextFormat.vbVCenter Or enuTextFormat.vbSingleLine Or enuTextFormat.vbWordBreak
+                nFlags = enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine Or enuTextFormat.enuTextFormatWordBreak
                 fX = fX + 2
 
             Case IVTControls.enuAlignment.vbCenter
-                nFlags = enuTextFormat.vbCenter Or enuTextFormat.vbVCenter Or enuTextFormat.vbSingleLine Or enuTextFormat.vbWordBreak
+                nFlags = enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine Or enuTextFormat.enuTextFormatWordBreak
                 fX = fX + 1
 
             Case IVTControls.enuAlignment.vbRightJustify
-                nFlags = enuTextFormat.vbRight Or enuTextFormat.vbVCenter Or enuTextFormat.vbSingleLine Or enuTextFormat.vbWordBreak
+                nFlags = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine Or enuTextFormat.enuTextFormatWordBreak
                 fX = fX + 0
 
             Case Else
-                nFlags = enuTextFormat.vbLeft Or enuTextFormat.vbVCenter Or enuTextFormat.vbSingleLine Or enuTextFormat.vbWordBreak
+                nFlags = enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatSingleLine Or enuTextFormat.enuTextFormatWordBreak
 
         End Select
 
@@ -1885,23 +1885,23 @@ NextColumn:
     End Sub
 
     Private Sub DrawContinuationLine(ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single)
-        moPicture.Line(enuDrawingMode.vbcopypen, fX + fWidth / 2, fY, fX + fWidth / 2, fY + fHeight, &HFF0000FF)
+        moPicture.Line(enuLineFlags.Line, fX + fWidth / 2, fY, fX + fWidth / 2, fY + fHeight, &HFF0000FF)
     End Sub
 
     Private Sub DrawRowColumnLine(ByVal lBackgroundColor As Integer, ByVal lPerRowBackgroundColor As Integer, ByVal bPerRowBackgroundColor As Boolean, ByVal bDrawRowLine As Boolean, ByVal bDrawColumnLine As Boolean, ByVal bSelected As Boolean, ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single)
         If (bSelected) Then
             ' The selection fill replaces both the column colour and the per-row colour.
-            moPicture.Line(enuDrawingMode.vbsolidcopy, fX, fY, fX + fWidth, fY + fHeight, &HFF400000)
+            moPicture.Line(enuLineFlags.BF, fX, fY, fX + fWidth, fY + fHeight, &HFF400000)
         Else
             If (bPerRowBackgroundColor) Then
-                moPicture.Line(enuDrawingMode.vbsolidcopy, fX, fY, fX + fWidth, fY + fHeight, lPerRowBackgroundColor)
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + fWidth, fY + fHeight, lPerRowBackgroundColor)
             Else
-                moPicture.Line(enuDrawingMode.vbsolidcopy, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
             End If
         End If
         ' Lines go on the right and bottom edges only, so adjacent cells share one line.
-        If (bDrawColumnLine) Then moPicture.Line(enuDrawingMode.vbcopypen, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFF323232)
-        If (bDrawRowLine) Then moPicture.Line(enuDrawingMode.vbcopypen, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFF323232)
+        If (bDrawColumnLine) Then moPicture.Line(enuLineFlags.Line, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFF323232)
+        If (bDrawRowLine) Then moPicture.Line(enuLineFlags.Line, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFF323232)
 
     End Sub
 
@@ -1953,14 +1953,14 @@ NextColumn:
 
                 If y1 < fGridBottom Then
                     If y2 > fGridBottom Then y2 = fGridBottom
-                    moPicture.Line(enuDrawingMode.vbcopypen, x1, y1, x2, y2, mlForeColor Or &HFF000000)
+                    moPicture.Line(enuLineFlags.Line, x1, y1, x2, y2, mlForeColor Or &HFF000000)
                 End If
             Next lTickMark
 
             ' The base line runs at the bar bottom, clamped to the grid bottom.
             y2 = CShort(fY + (mnRowHeight - .nImageHeight) / 2) + fTickHeight
             If y2 > fGridBottom Then y2 = fGridBottom
-            moPicture.Line(enuDrawingMode.vbcopypen, fX, y2, fX + fWidth, y2, mlForeColor Or &HFF000000)
+            moPicture.Line(enuLineFlags.Line, fX, y2, fX + fWidth, y2, mlForeColor Or &HFF000000)
         End With
     End Sub
 
@@ -2006,7 +2006,7 @@ NextColumn:
                     y2 = fY + mfGridHeight
                 End If
 
-                moPicture.Line(enuDrawingMode.vbsolidcopy, x1, y1, x2, y2, .lImageColor)
+                moPicture.Line(enuLineFlags.BF, x1, y1, x2, y2, .lImageColor)
             End If
 
         End With
@@ -2059,7 +2059,7 @@ NextColumn:
             x2 = x1 + fImageWidthPixels
             y2 = y1 + fImageHeightPixels
 
-            moPicture.Line(enuDrawingMode.vbsolidcopy, x1, y1, x2, y2, .lImageColor)
+            moPicture.Line(enuLineFlags.BF, x1, y1, x2, y2, .lImageColor)
 
         End With
 
@@ -2112,7 +2112,7 @@ NextColumn:
 
             fLeft = fX + nBorder
             fBottom = fY + (mnRowHeight - (mnRowHeight - 5)) / 2
-            moPicture.Line(enuDrawingMode.vbInvert, fLeft, fBottom, fLeft + fPixelWidth, fBottom + fPixelHeight + 1, &HFF323232)
+            moPicture.Line(enuLineFlags.B, fLeft, fBottom, fLeft + fPixelWidth, fBottom + fPixelHeight + 1, &HFF323232)
 
             '****************************************************************************
             ' Trendbild aufbauen >> Linkes Segment und Balken
@@ -2125,7 +2125,7 @@ NextColumn:
             sngY = fBottom + fPixelHeight
             ' Colour -1 has all bits set, i.e. opaque white. It fills the parts of the gauge
             ' outside the two indicator bars.
-            moPicture.Line(enuDrawingMode.vbsolidcopy, fLeft, fBottom, fTop, sngY, -1)
+            moPicture.Line(enuLineFlags.BF, fLeft, fBottom, fTop, sngY, -1)
             fLeft = fTop
 
             'Wenn der Tendstrich überläuft, dann soll  sich der Strich
@@ -2151,18 +2151,18 @@ NextColumn:
                         sngHeight = fLeft - sngHeight
                         'Ueberlauf darf nicht über den definierten Bereich zeichnen
                         If sngHeight < fX + nBorder Then sngHeight = fX + nBorder
-                        moPicture.Line(enuDrawingMode.vbsolidcopy, fLeft, fBottom, sngHeight, sngY, TIIf(bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
+                        moPicture.Line(enuLineFlags.BF, fLeft, fBottom, sngHeight, sngY, TIIf(bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
                     End If
 
                 Else
                     fTop = fLeft + (nRight - nLeft) * fSliceStep
                 End If
 
-                moPicture.Line(enuDrawingMode.vbInvert, fLeft, fBottom, fLeft, sngY, &HFF323232)
+                moPicture.Line(enuLineFlags.B, fLeft, fBottom, fLeft, sngY, &HFF323232)
             End If
 
             'Das ganze Bild mit Trend zeichenen
-            moPicture.Line(enuDrawingMode.vbsolidcopy, fLeft, fBottom, fTop, sngY, TIIf(bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
+            moPicture.Line(enuLineFlags.BF, fLeft, fBottom, fTop, sngY, TIIf(bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
             fLeft = fTop
 
             '****************************************************************************
@@ -2175,7 +2175,7 @@ NextColumn:
             Else
                 'Der Leadingstrich ist weiter rechts
                 fTop = fLeft + (nRight - nLeft - nOverFlow) * fSliceStep
-                moPicture.Line(enuDrawingMode.vbInvert, fTop, fBottom, fTop, sngY, &HFF323232)
+                moPicture.Line(enuLineFlags.B, fTop, fBottom, fTop, sngY, &HFF323232)
 
                 'Hier wird der sich verkehrende Balken des UEberlaufindikators gezeichnet.
                 'Links startet jetzt der Strich, rechts ist die Gegenseite
@@ -2187,13 +2187,13 @@ NextColumn:
                 End If
             End If
 
-            moPicture.Line(enuDrawingMode.vbsolidcopy, fLeft, fBottom, fTop, sngY, TIIf(Not bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
+            moPicture.Line(enuLineFlags.BF, fLeft, fBottom, fTop, sngY, TIIf(Not bOverL, &HFFFF0000, .tLeadingIndi.lClockColor))
             fLeft = fTop
             fTop = fRight
 
             ' The white remainder on the right is drawn only when more than 1 px is left.
             If fTop - fLeft > 1 Then
-                moPicture.Line(enuDrawingMode.vbsolidcopy, fLeft, fBottom, fTop, sngY, -1)
+                moPicture.Line(enuLineFlags.BF, fLeft, fBottom, fTop, sngY, -1)
             End If
         End With
 
@@ -2257,13 +2257,13 @@ NextColumn:
                     If fEndX > fX + fWidth Then Exit For
 
                     lColor = &HFF000000 Or .tColSetup.alColors(i)
-                    moPicture.Line(enuDrawingMode.vbsolidcopy, fOrgX, sngY, fEndX, fHeightLine, lColor)
-                    moPicture.Line(enuDrawingMode.vbInvert, fOrgX, sngY, fEndX, fHeightLine, &HFF323232)
+                    moPicture.Line(enuLineFlags.BF, fOrgX, sngY, fEndX, fHeightLine, lColor)
+                    moPicture.Line(enuLineFlags.B, fOrgX, sngY, fEndX, fHeightLine, &HFF323232)
 
                     ' Current timeframes get an extra mark in the upper right quarter of their
                     ' box.
                     If .tColSetup.abCurrTimeframes(i) Then
-                        moPicture.Line(enuDrawingMode.vbInvert, fOrgX + sngWidth - sngWidth / 2, sngY, fEndX, fHeightLine - sngHeight + sngHeight / 2, &HFF323232)
+                        moPicture.Line(enuLineFlags.B, fOrgX + sngWidth - sngWidth / 2, sngY, fEndX, fHeightLine - sngHeight + sngHeight / 2, &HFF323232)
                     End If
 
                 End If
@@ -2336,8 +2336,8 @@ NextColumn:
 
         ' Selected rows get a light background behind the mark, but only when there is a
         ' signal.
-        If (bSelected And nSignal <> enuSignals.vbSGSignalNone) Then
-            moPicture.Line(enuDrawingMode.vbsolidcopy, sngTop - 1, sngSign - 1, sngTop + sngLeft + 2, sngSign + sngH + 2, &HFFF0F0F0)
+        If (bSelected And nSignal <> enuSignals.enuSignalsNone) Then
+            moPicture.Line(enuLineFlags.BF, sngTop - 1, sngSign - 1, sngTop + sngLeft + 2, sngSign + sngH + 2, &HFFF0F0F0)
         End If
 
         Select Case nSignal
@@ -2345,54 +2345,54 @@ NextColumn:
 
             ' Long marks point up and short marks point down. Confirmed variants draw a second
             ' triangle inset in the first, and done variants draw the arrow twice, 1 px apart.
-            Case enuSignals.vbSGSignalLong
+            Case enuSignals.enuSignalsLong
                 moPicture.Triangle(sngTop, sngSign + sngH, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft, sngSign + sngH, nLongSignalColor, nLongSignalColor)
 
 
-            Case enuSignals.vbSGSignalLongConfirmed
+            Case enuSignals.enuSignalsTradingLong
                 moPicture.Triangle(sngTop, sngSign + sngH, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft, sngSign + sngH, nLongSignalColor, nLongSignalColor)
                 moPicture.Triangle(sngTop + 1, sngSign + sngH, sngTop + sngLeft / 2, sngSign + 1, sngTop - 1 + sngLeft, sngSign + sngH, nLongSignalColor, &HFFF0F0F0)
 
 
-            Case enuSignals.vbSGSignalLongDone
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 2, sngSign + sngH, nLongSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft - sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
+            Case enuSignals.enuSignalsReinforcingLong
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 2, sngSign + sngH, nLongSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft - sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
 
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 2, sngSign + sngH, nLongSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft - sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 2, sngSign + sngH, nLongSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft - sngLeft / 4, sngSign + sngH / 2, nLongSignalColor)
 
 
-            Case enuSignals.vbSGSignalShort
+            Case enuSignals.enuSignalsShort
                 moPicture.Triangle(sngTop, sngSign, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft, sngSign, nShortSignalColor, nShortSignalColor)
 
 
-            Case enuSignals.vbSGSignalShortConfirmed
+            Case enuSignals.enuSignalsTradingShort
                 moPicture.Triangle(sngTop, sngSign, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft, sngSign, nShortSignalColor, nShortSignalColor)
                 moPicture.Triangle(sngTop + 3, sngSign + 2, sngTop + sngLeft / 2, sngSign + sngH - 3, sngTop - 3 + sngLeft, sngSign + 2, &HFFF0F0F0, &HFFF0F0F0)
 
 
-            Case enuSignals.vbSGSignalShortDone
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 2, sngSign + sngH, nShortSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft - sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
+            Case enuSignals.enuSignalsReinforcingShort
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft / 2, sngSign + sngH, nShortSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft - sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
 
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 2, sngSign + sngH, nShortSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign + sngH, sngTop + 1 + sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
-                moPicture.Line(enuDrawingMode.vbcopypen, sngTop + 1 + sngLeft / 2, sngSign + sngH, sngTop + 1 + sngLeft - sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
-
-
-            Case enuSignals.vbSGSignalReversal, enuSignals.vbSGSignalReversalDone
-                moPicture.Line(enuDrawingMode.vbsolidcopy, sngTop + sngLeft / 4, sngSign + sngH / 4, sngTop + sngLeft - sngLeft / 4, sngSign + sngH - sngH / 4, &HFF000000)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign, sngTop + 1 + sngLeft / 2, sngSign + sngH, nShortSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign + sngH, sngTop + 1 + sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
+                moPicture.Line(enuLineFlags.Line, sngTop + 1 + sngLeft / 2, sngSign + sngH, sngTop + 1 + sngLeft - sngLeft / 4, sngSign + sngH / 2, nShortSignalColor)
 
 
-            Case enuSignals.vbSGSignalReversalLongConfirmed
+            Case enuSignals.enuSignalsExit, enuSignals.enuSignalsPendingExit
+                moPicture.Line(enuLineFlags.BF, sngTop + sngLeft / 4, sngSign + sngH / 4, sngTop + sngLeft - sngLeft / 4, sngSign + sngH - sngH / 4, &HFF000000)
+
+
+            Case enuSignals.enuSignalsPendingLong
                 moPicture.Triangle(sngTop, sngSign, sngTop + sngLeft / 2, sngSign + sngH, sngTop + sngLeft, sngSign, nShortSignalColor, nShortSignalColor)
                 moPicture.Ellipse(sngTop + sngLeft / 8, sngSign, sngTop + 6 * sngLeft / 8, sngSign + 3 * sngH / 4, nShortSignalColor, &HFFFFFFFF, 0.35, 0.15, 0)
 
 
-            Case enuSignals.vbSGSignalReversalShortConfirmed
+            Case enuSignals.enuSignalsPendingShort
                 moPicture.Triangle(sngTop, sngSign + sngH, sngTop + sngLeft / 2, sngSign, sngTop + sngLeft, sngSign + sngH, nLongSignalColor, nLongSignalColor)
                 moPicture.Ellipse(sngTop + sngLeft / 8, sngSign + sngH, sngTop + 6 * sngLeft / 8, sngSign + sngH / 4, nLongSignalColor, &HFFFFFFFF, 0.35, 0.15, 0)
 
@@ -2436,10 +2436,10 @@ NextColumn:
 
         ' Backtest and projection patterns are drawn like live ones. Any other direction draws
         ' nothing.
-        If (nDirection = enuPatternDirection.vbSGPatternLong Or nDirection = enuPatternDirection.vbSGPatternBacktestLong Or nDirection = enuPatternDirection.vbSGPatternProjectionLong) Then
+        If (nDirection = enuPatternDirection.enuLongCurrent Or nDirection = enuPatternDirection.enuLongRecent Or nDirection = enuPatternDirection.enuLongDistant) Then
             moPicture.Ellipse(fX1, fY1, fX1 + fX2, fY1 + fY2, nLongSignalColor, nLongSignalColor, 0, 0, 0)
 
-        ElseIf (nDirection = enuPatternDirection.vbSGPatternShort Or nDirection = enuPatternDirection.vbSGPatternBacktestShort Or nDirection = enuPatternDirection.vbSGPatternProjectionShort) Then
+        ElseIf (nDirection = enuPatternDirection.enuShortCurrent Or nDirection = enuPatternDirection.enuShortRecent Or nDirection = enuPatternDirection.enuShortDistant) Then
             moPicture.Ellipse(fX1, fY1, fX1 + fX2, fY1 + fY2, nShortSignalColor, nShortSignalColor, 0, 0, 0)
 
 
@@ -2870,7 +2870,7 @@ NextColumn:
         Dim oControl As ZenveLor.IOTGraph
         moPicture = oPicture
 
-        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.enuZOrderDefault, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.enuZOrderMiddle, msName)
 
         mlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
 
@@ -2939,11 +2939,11 @@ NextColumn:
 
                 ' A drag from a data cell starts with the left button alone or with Ctrl. The
                 ' column name comes from hierarchy 0 whatever the row's hierarchy.
-                If Not bDeadArea And lRecord >= 0 And nButton = enuMouseButtons.vbsgLeft And (nShift = enuKeyMasks.vbNothing OrElse nShift = enuKeyMasks.vbCtrlMask) Then
+                If Not bDeadArea And lRecord >= 0 And nButton = enuMouseButtons.enuLeftButton And (nShift = enuKeyMasks.enuNoMask OrElse nShift = enuKeyMasks.enuCtrlMask) Then
 
                     RaiseEvent DragDropStart(nHierarchy, matColumns(0, nColumn).sName, lRecord)
 
-                ElseIf nButton = enuMouseButtons.vbsgLeft AndAlso nShift = enuKeyMasks.vbNothing AndAlso lRecord < 0 Then
+                ElseIf nButton = enuMouseButtons.enuLeftButton AndAlso nShift = enuKeyMasks.enuNoMask AndAlso lRecord < 0 Then
 
                     ' A header drag starts only for controls whose name contains "FL" after
                     ' the first character. IndexOf > 0 excludes a name that starts with it.
@@ -2979,7 +2979,7 @@ NextColumn:
 
             ' Children keep receiving moves while the left button is held outside the grid, so
             ' a scrollbar drag continues past the edge.
-            If (bHit Or nButton = enuMouseButtons.vbsgLeft) Then
+            If (bHit Or nButton = enuMouseButtons.enuLeftButton) Then
 
                 For Each oControl In mcolControls
 
@@ -2995,7 +2995,7 @@ NextColumn:
 
             End If
 
-            If (bHit And nButton = enuMouseButtons.vbsgNone) Then
+            If (bHit And nButton = enuMouseButtons.enuNoButton) Then
 
                 ConvertXYToRowCol(fX, fY, fOriX, fOriY, nHierarchy, nColumn, lRecord, bDeadArea, lRow)
 
@@ -3012,7 +3012,7 @@ NextColumn:
                 ' This reads as (no button And no tooltip yet And 3 s since the last reset) Or
                 ' tooltip already shown. The tooltip appears after 3 s of hovering and then
                 ' follows the mouse until it leaves the grid.
-                If nButton = enuMouseButtons.vbsgNone And Not mbTooltip And Now.Subtract(mdTooltipTime).TotalSeconds >= 3 Or mbTooltip Then
+                If nButton = enuMouseButtons.enuNoButton And Not mbTooltip And Now.Subtract(mdTooltipTime).TotalSeconds >= 3 Or mbTooltip Then
 
                     mbTooltip = True
 

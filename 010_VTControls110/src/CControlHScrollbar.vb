@@ -13,6 +13,10 @@ Imports VTControls110.IVTControls.enuControlTypes
 Public Class CControlHScrollbar
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsHScrollbar, IVTControls.enuTextureID.enuTextureHScrollbar)
+    End Sub
+
 #Region "Events"
     ''' <summary>
     ''' bMouseClick is True for arrow or track clicks and False when the Value property is set.
@@ -291,7 +295,7 @@ ErrHandler:
 
     Friend Overrides Sub Initialize(ByVal oPicture As IOTPicture)
         moPicture = oPicture
-        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder_Graph_CtlHScrollbar, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
         mlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
     End Sub
 
@@ -312,8 +316,8 @@ ErrHandler:
         ' handled. True tells the host the press was consumed.
         If fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And _
             fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight And _
-            mbEnabled And mbVisible And nButton = enuMouseButtonLeft And _
-            nShift = enuNoKeyMask Then
+            mbEnabled And mbVisible And nButton = enuMouseButtons.enuLeftButton And _
+            nShift = enuKeyMasks.enuNoMask Then
             '*** D/Tooltip ***
             mbTooltip = False
             ' Restarts the tooltip delay so the tooltip stays hidden after a click.
@@ -376,7 +380,7 @@ ErrHandler:
         If mbEnabled And mbVisible Then
             ' The bit test keeps the drag going while other buttons are also held. mbClicked is
             ' set only by a press on the slider.
-            If (nButton And enuMouseButtonLeft) = enuMouseButtonLeft And mbClicked Then
+            If (nButton And enuMouseButtons.enuLeftButton) = enuMouseButtons.enuLeftButton And mbClicked Then
                 '*** Dragging ***
                 lValue = mlValue
                 ' Turns the pointer into a slider left edge in the same frame that
@@ -403,7 +407,7 @@ ErrHandler:
                 mbDirty = True
             End If
             '*** D/Tooltip ***
-            If nButton = enuNoMouseButton And Not mbTooltip And (Now - mdTooltipTime).TotalSeconds >= 3 Then
+            If nButton = enuMouseButtons.enuNoButton And Not mbTooltip And (Now - mdTooltipTime).TotalSeconds >= 3 Then
                 mbTooltip = True
                 moClient.ShowToolTip(msToolTip, fX, fY)
             ElseIf mbTooltip Then

@@ -12,6 +12,10 @@ Imports ZenveLor.modOTError
 Public Class CControlLabel
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsLabel, IVTControls.enuTextureID.enuTextureWhiteSquare)
+    End Sub
+
 #Region "ClassInfo"
     Public Const ClassId As String = "CC1AA988-419C-4D34-9012-8FAB3860E0B5"
     Public Const InterfaceId As String = "F0B821A2-54EF-4952-8868-9EA624F0C460"
@@ -47,7 +51,7 @@ Public Class CControlLabel
 
         ' A clean label only replays its cached buffer. Only a dirty one is cleared and rebuilt.
         If (mbDirty = True) Then
-            moPicture.EnableBuffer(mlBuffer, True)
+            moPicture.EnableBuffer(mlBuffer, True, 0)
             moPicture.ClearBuffer(mlBuffer)
             fX = fX + mfX
             fY = fY + mfY
@@ -61,15 +65,15 @@ Public Class CControlLabel
                 ' Only centred text is also centred vertically; left and right alignment stick to
                 ' the top. Any other value leaves nFormat at zero.
                 Select Case mnAlignment
-                    Case IVTControls.enuAlignment.enuHCenter : nFormat = enuTextFormat_ALIGN_HCENTER Or enuTextFormat_ALIGN_VCENTER Or enuTextFormat_NO_CLIP
-                    Case IVTControls.enuAlignment.enuRight : nFormat = enuTextFormat_ALIGN_RIGHT Or enuTextFormat_ALIGN_TOP Or enuTextFormat_NO_CLIP
-                    Case IVTControls.enuAlignment.enuLeft : nFormat = enuTextFormat_ALIGN_LEFT Or enuTextFormat_ALIGN_TOP Or enuTextFormat_NO_CLIP
+                    Case IVTControls.enuAlignment.vbCenter : nFormat = enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatNoClip
+                    Case IVTControls.enuAlignment.vbRightJustify : nFormat = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatTop Or enuTextFormat.enuTextFormatNoClip
+                    Case IVTControls.enuAlignment.vbLeftJustify : nFormat = enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatTop Or enuTextFormat.enuTextFormatNoClip
                 End Select
                 moPicture.Text(msCaption, fX, fY, mfWidth, mfHeight, mlForeColor, moFont, nFormat)
             End If
         End If
         moPicture.DrawBuffer(mlBuffer)
-        moPicture.EnableBuffer(0)
+        moPicture.EnableBuffer(0, True, 0)
         mbDirty = False
     End Sub
 
@@ -97,7 +101,7 @@ Public Class CControlLabel
 
     Friend Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture)
         moPicture = oPicture
-        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuIOTGraph, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
         mlTexture = moPicture.LoadTexture(gsTexturePath, &H100, -65281)
     End Sub
 

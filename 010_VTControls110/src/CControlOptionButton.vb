@@ -12,6 +12,10 @@ Imports ZenveLor.modOTError
 Public Class CControlOptionButton
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsOptionButton, IVTControls.enuTextureID.enuTextureOptionButton)
+    End Sub
+
 #Region " Class Identifiers "
 
     Public Const ClassId = "E1B9B7D2-DB1D-4E22-94E7-C42AEAD02D44"
@@ -127,7 +131,7 @@ Public Class CControlOptionButton
         Dim fTV As Single
 
         If (mbDirty = True) Then
-            moPicture.EnableBuffer(mlBuffer, True)
+            moPicture.EnableBuffer(mlBuffer, True, 0)
             moPicture.ClearBuffer(mlBuffer)
             fX = fX + mfX
             ' Centres the glyph vertically and lifts it one pixel, truncated toward zero. A height
@@ -154,13 +158,13 @@ Public Class CControlOptionButton
                     ' The caption starts 3 pixels right of the glyph but keeps the full control
                     ' width.
                     moPicture.Text(msCaption, fX + gaoTexture(mnStyle).nWidth + 3, fY, mfWidth, mfHeight, mlForeColor, moFont, _
-                        enuTextFormat_ALIGN_LEFT Or enuTextFormat_ALIGN_TOP Or enuTextFormat_NO_CLIP)
+                        enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatTop Or enuTextFormat.enuTextFormatNoClip)
                 End If
             End With
             mbDirty = False
         End If
         moPicture.DrawBuffer(mlBuffer)
-        moPicture.EnableBuffer(0)
+        moPicture.EnableBuffer(0, True, 0)
         mbDirty = False
     End Sub
 
@@ -174,7 +178,7 @@ Public Class CControlOptionButton
         Dim fTV As Single
 
         If (mbDirty = True) Then
-            moPicture.EnableBuffer(mlBuffer, True)
+            moPicture.EnableBuffer(mlBuffer, True, 0)
             moPicture.ClearBuffer(mlBuffer)
             fX = fX + mfX
             fY = fY + mfY
@@ -216,15 +220,15 @@ Public Class CControlOptionButton
                 ' margin on each side.
                 If (.bCaptionUsesBorder = True) Then
                     moPicture.Text(msCaption, fX + .nBorderWidth, fY, mfWidth - .nBorderWidth, mfHeight, mlForeColor, moFont, _
-                        enuTextFormat_ALIGN_HCENTER Or enuTextFormat_ALIGN_VCENTER Or enuTextFormat_NO_CLIP)
+                        enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatNoClip)
                 Else
                     moPicture.Text(msCaption, fX + 2, fY, mfWidth - 4, mfHeight, mlForeColor, moFont, _
-                        enuTextFormat_ALIGN_HCENTER Or enuTextFormat_ALIGN_VCENTER Or enuTextFormat_NO_CLIP)
+                        enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatNoClip)
                 End If
             End With
         End If
         moPicture.DrawBuffer(mlBuffer)
-        moPicture.EnableBuffer(0)
+        moPicture.EnableBuffer(0, True, 0)
         mbDirty = False
     End Sub
 #End Region
@@ -256,7 +260,7 @@ Public Class CControlOptionButton
 
     Friend Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture)
         moPicture = oPicture
-        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuIOTGraph, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, msName)
         mlTexture = moPicture.LoadTexture(gsTexturePath, &H100, -65281)
     End Sub
 

@@ -9,6 +9,10 @@ Imports ZenveLor.modOTError
 Public Class CControlStatusbar
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsStatusbar, IVTControls.enuTextureID.enuTextureRTStatus)
+    End Sub
+
     ''' <summary>
     ''' The texture coordinates are used only when bImage is set. Panel indices are zero-based, up
     ''' to NumPanels - 1.
@@ -364,13 +368,13 @@ Public Class CControlStatusbar
         fY = fY + mfY
 
         ' cleanup any 3D affects:
-        moPicture.Line((enuLineFlags.lfNoClip Or enuLineFlags.lfNoLighting Or enuLineFlags.lfSolid), fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
+        moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
 
         For nPanel = 0 To mnNumPanels - 1
             With matPanels(nPanel)
                 ' draw header
-                moPicture.Line((enuLineFlags.lfNoClip Or enuLineFlags.lfNoLighting Or enuLineFlags.lfSolid), fX, fY, fX + .fWidth, fY + mfHeight, .lBackColor)
-                moPicture.Line((enuLineFlags.lfNoClip Or enuLineFlags.lfNoLighting Or enuLineFlags.lfBox), fX, fY, fX + .fWidth, fY + mfHeight, &HFF000000)
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + .fWidth, fY + mfHeight, .lBackColor)
+                moPicture.Line(enuLineFlags.B, fX, fY, fX + .fWidth, fY + mfHeight, &HFF000000)
                 ' The image is inset 1 unit at the left and 3 units from the top, inside the
                 ' outline.
                 If .bImage Then moPicture.Texture(mlTexture, .lBackColor, .fTU1, .fTV1, .fTU2, .fTV2, 0, 0, fX + 1, fY + 3, .fWidth - 2, mfHeight - 3)
@@ -380,9 +384,9 @@ Public Class CControlStatusbar
                     ' reuses the flags of the previous panel that had text, or 0 for the first
                     ' one.
                     Select Case .nAlignment
-                        Case IVTControls.enuAlignment.OTALIGN_CENTER : eAlign = enuTextFormat.DT_CENTER Or enuTextFormat.DT_VCENTER Or enuTextFormat.DT_NOPREFIX Or enuTextFormat.DT_WORD_ELLIPSIS
-                        Case IVTControls.enuAlignment.OTALIGN_RIGHT : eAlign = enuTextFormat.DT_RIGHT Or enuTextFormat.DT_NOPREFIX Or enuTextFormat.DT_WORD_ELLIPSIS
-                        Case IVTControls.enuAlignment.OTALIGN_LEFT : eAlign = enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX Or enuTextFormat.DT_WORD_ELLIPSIS
+                        Case IVTControls.enuAlignment.vbCenter : eAlign = enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter Or enuTextFormat.enuTextFormatNoPrefix Or enuTextFormat.enuTextFormatWordEllipsis
+                        Case IVTControls.enuAlignment.vbRightJustify : eAlign = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatNoPrefix Or enuTextFormat.enuTextFormatWordEllipsis
+                        Case IVTControls.enuAlignment.vbLeftJustify : eAlign = enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix Or enuTextFormat.enuTextFormatWordEllipsis
                     End Select
                     moPicture.Text(.sText, fX + 3, fY + 2, .fWidth - 6, mfHeight - 4, mlForeColor, moFont, eAlign)
                 End If

@@ -6,6 +6,10 @@
 Public Class CControlVScrollbar
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsVScrollbar, IVTControls.enuTextureID.enuTextureVScrollbar)
+    End Sub
+
     ''' <summary>
     ''' bMouseClick is True when the change came from a click or the wheel, and False when the Value
     ''' property was set.
@@ -276,7 +280,7 @@ Public Class CControlVScrollbar
     Friend Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture)
         moPicture = oPicture
 
-        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.ENU_BUFFER_INTERFACE, msName)
+        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.enuZOrderFront, msName)
         mlTexture = moPicture.LoadTexture(gsTexturePath, 256, &HFFFF00FF)
     End Sub
 
@@ -295,7 +299,7 @@ Public Class CControlVScrollbar
         Dim lValue As Integer
         ' Only a plain left click inside the visible, enabled bar is handled. Any modifier key
         ' makes the bar ignore the click.
-        If fX >= (mfX + fOriX) And fX <= (mfX + fOriX + mfWidth) And fY >= (mfY + fOriY) And fY <= (mfY + fOriY + mfHeight) And mbEnabled And mbVisible And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = ZenveLor.enuKeyMasks.enuNone Then
+        If fX >= (mfX + fOriX) And fX <= (mfX + fOriX + mfWidth) And fY >= (mfY + fOriY) And fY <= (mfY + fOriY + mfHeight) And mbEnabled And mbVisible And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = ZenveLor.enuKeyMasks.enuNoMask Then
             ' Any press hides the tooltip and restarts its 3-second hover timer.
             mbTooltip = False
             mdTooltipTime = Now

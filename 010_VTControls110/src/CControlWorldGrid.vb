@@ -6,6 +6,10 @@
 Public Class CControlWorldGrid
     Inherits CControlBase
 
+    Public Sub New()
+        MyBase.New(IVTControls.enuControlTypes.enuControlsWorldGrid, IVTControls.enuTextureID.enuTextureWhiteSquare)
+    End Sub
+
     ''' <summary>
     ''' Scale handle from Create3DIdentityScale, passed to EnableBuffer when drawing.
     ''' </summary>
@@ -58,7 +62,7 @@ Public Class CControlWorldGrid
     Friend Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture)
         moPicture = oPicture
 
-        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.ENU_BUFFER_INTERFACE, "WorldGrid")
+        mlBuffer = moPicture.CreateBuffer(Me, ZenveLor.enuZOrder.enuZOrderFront, "WorldGrid")
         mlScale = moPicture.Create3DIdentityScale()
         ' Within this class only Initialize marks the grid dirty, so the lines are built once and
         ' then replayed by Draw.

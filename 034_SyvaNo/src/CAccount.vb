@@ -97,6 +97,15 @@ Public Class CAccount
     Private mfProfitPerTrade As Single 'mfProfitPerTrade
 
     ''' <summary>
+    ''' Strings start empty, as CompareTo and the setters expect.
+    ''' </summary>
+    Public Sub New()
+        msAccountName = "" : msAccountNumber = "" : msCustomerInfo = "" : msBank = "" : msBranch = ""
+        moCommissions = New CCommissions
+        matTransactions = New IAccount.TypeAccountTransaction() {}
+    End Sub
+
+    ''' <summary>
     ''' Compares name, number, type, bank, branch, commission settings, balances, permissions and
     ''' flags in turn, and returns the first non-zero result. Fields not listed here, such as the
     ''' buying-power split, total positions value and performance figures, never affect the result.
@@ -395,6 +404,51 @@ Public Class CAccount
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes the fields in the order FromBinary reads them back.
+    ''' </summary>
+    Private Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IAccount.ToBinary
+        CBinaryUtils.StringToBinary(msAccountName, oWriter)
+        CBinaryUtils.StringToBinary(msAccountNumber, oWriter)
+        CBinaryUtils.StringToBinary(msBank, oWriter)
+        CBinaryUtils.StringToBinary(msBranch, oWriter)
+        CBinaryUtils.StringToBinary(msCustomerInfo, oWriter)
+        oWriter.Write(CShort(mnAccountType))
+        oWriter.Write(mbDefaultAccount)
+
+        moCommissions.ToBinary(oWriter)
+
+        oWriter.Write(mdCredit)
+        oWriter.Write(mdCurrentCash)
+        oWriter.Write(mdCurrentBP)
+        oWriter.Write(mdCurrentEquity)
+        oWriter.Write(mdLongPositionsValue)
+        oWriter.Write(mdShortPositionsValue)
+        oWriter.Write(mdCurrentExcess)
+        oWriter.Write(mdRealizedPL)
+        oWriter.Write(mdMargin)
+        oWriter.Write(mdMorningBP)
+        oWriter.Write(mdMorningCash)
+        oWriter.Write(mdMorningEquity)
+        oWriter.Write(mdMorningExcess)
+        oWriter.Write(mdMorningOvernightBP)
+
+        oWriter.Write(mdOpeningBalance)
+        oWriter.Write(mfQuantityToday)
+        oWriter.Write(CShort(mnTaxType))
+        oWriter.Write(mnTradesToday)
+
+        oWriter.Write(mbRequireNotificationConfirmation)
+
+        oWriter.Write(matTransactions.Length)
+        For Each oTransaction As IAccount.TypeAccountTransaction In matTransactions
+            oWriter.Write(oTransaction.dTransDate.ToOADate)
+            oWriter.Write(CShort(oTransaction.nTransType))
+            oWriter.Write(oTransaction.dAmount)
+            CBinaryUtils.StringToBinary(oTransaction.sMemo, oWriter)
+        Next
     End Sub
 
     ''' <summary>

@@ -12,6 +12,11 @@ Public Class CAccountCollection
 	Private mcolAccounts As Dictionary(Of String, IAccount)
 	Private moAccountsLock As System.Threading.ReaderWriterLockSlim
 
+	Public Sub New()
+		mcolAccounts = New Dictionary(Of String, IAccount)
+		moAccountsLock = New System.Threading.ReaderWriterLockSlim()
+	End Sub
+
 
 	''' ============================================================================
 	''' <summary>Adds an Account to the collection identified by the given name</summary>

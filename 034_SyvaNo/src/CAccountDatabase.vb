@@ -34,6 +34,15 @@ Public Class CAccountDatabase
 	Private moBrokerageDB As dao.Database
 
 
+	''' <summary>
+	''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+	''' </summary>
+	Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
+		msBroker = sBroker
+		moBrokerageDB = oBrokerageDB
+		SetupQueryDefs()
+	End Sub
+
 	''' ============================================================================
 	''' <summary>Destructor</summary>
 	''' ============================================================================

@@ -27,9 +27,9 @@ Public Class CAccountUtils
 			' Only deposit and withdrawal have names; any other transaction type falls through and
 			' the function returns Nothing.
 			Select Case nTransType
-				Case IAccount.enuTransactionType.ttDEPOSIT
+				Case IAccount.enuTransactionType.enuDeposit
 					Return TL("Deposit")
-				Case IAccount.enuTransactionType.ttWITHDRAWAL
+				Case IAccount.enuTransactionType.enuWithdrawal
 					Return TL("Withdrawal")
 			End Select
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)

@@ -222,7 +222,7 @@ Public Class CBrokerUtils
             oSubPosition.Margin = oOpenOrder.Margin
 
             oSubPosition.EntryDate = Now
-            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.DailySub
+            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily
             oSubPosition.Compression = 1
 
             Return oSubPosition
@@ -257,7 +257,7 @@ Public Class CBrokerUtils
             oSubPosition.Margin = oSymbol.Margin
 
             oSubPosition.EntryDate = Now
-            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.DailySub
+            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily
             oSubPosition.Compression = 1
 
             Return oSubPosition
@@ -289,7 +289,7 @@ Public Class CBrokerUtils
             oSubPosition.UnderlyerSymbolType = oPositionMgr.SymbolType
 
             oSubPosition.EntryDate = Now
-            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.DailySub
+            oSubPosition.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily
             oSubPosition.Compression = 1
 
             Return oSubPosition
@@ -363,7 +363,7 @@ Public Class CBrokerUtils
             Dim fQuantity As Single
 
             'if order is either a Sell or SellToClose, then the quantity is negative
-            If oOpenOrder.OrderAction = ZenveLor.IOrder.enuOrderAction.Sell OrElse oOpenOrder.OrderAction = ZenveLor.IOrder.enuOrderAction.SellToClose Then
+            If oOpenOrder.OrderAction = ZenveLor.IOrder.enuOrderAction.enuSell OrElse oOpenOrder.OrderAction = ZenveLor.IOrder.enuOrderAction.enuSellShort Then
                 If oOpenOrder.Quantity > 0 Then
                     fQuantity = -1 * oOpenOrder.Quantity
                 Else
@@ -376,7 +376,7 @@ Public Class CBrokerUtils
             ' Options, futures and CFDs use the margin-based calculation; every other type uses
             ' the stock calculation. Both receive the negated quantity, so a buy of 100 goes in as
             ' -100.
-            If oPosition.SymbolType = ZenveLor.enuSymbolType.Option OrElse oPosition.SymbolType = ZenveLor.enuSymbolType.Future OrElse oPosition.SymbolType = ZenveLor.enuSymbolType.CFD Then
+            If oPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption OrElse oPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeCFD Then
                 dQV = modCalculations.CalcMarginBasedOpenPL(oPosition, oOpenOrder.ExecutionPrice, -fQuantity)
             Else ' Stock, any other incase we do not catch in Calculations.
                 dQV = modCalculations.CalcStocksOpenPL(-fQuantity, oOpenOrder.ExecutionPrice)

@@ -41,6 +41,15 @@ Public Class CConfirmationData
     Private msBroker As String
 
     ''' <summary>
+    ''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+    ''' </summary>
+    Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As DAO.Database)
+        msBroker = sBroker
+        moBrokerageDB = oBrokerageDB
+        SetupQueryDefs()
+    End Sub
+
+    ''' <summary>
     ''' Drops only this object's reference to the database; the Database itself is not closed here.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -18,6 +18,10 @@ Public Class CMultiLeg
     Private mdLastPrice As Double
     Private mfQuantity As Single
 
+    Public Sub New()
+        msSymbol = ""
+    End Sub
+
     'Override the Initialize Lifetime service to prevent the CMultiLeg from being destroyed
     Public Overrides Function InitializeLifetimeService() As Object
         Dim ossRepObj As Object
@@ -97,7 +101,7 @@ Public Class CMultiLeg
         oLeg.LastPrice = mdLastPrice
         oLeg.Quantity = mfQuantity
 
-        If mnSymbolType = enuSymbolType.enuOption Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
             oLeg.OptionContract = Me.moOption.Clone
         End If
 
@@ -115,11 +119,25 @@ Public Class CMultiLeg
         mnOrderAction = oMultiLegSource.OrderAction
         mfQuantity = oMultiLegSource.Quantity
 
-        If mnSymbolType = enuSymbolType.enuOption Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
             If moOption Is Nothing Then
                 moOption = New COption
             End If
             moOption.CopyProperties(oMultiLegSource.OptionContract)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes the leg in the layout FromBinary reads.
+    ''' </summary>
+    Private Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IMultiLeg.ToBinary
+        CBinaryUtils.StringToBinary(msSymbol, oWriter)
+        oWriter.Write(CShort(mnSymbolType))
+        oWriter.Write(CShort(mnOrderAction))
+        oWriter.Write(mdLastPrice)
+        oWriter.Write(mfQuantity)
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
+            moOption.ToBinary(oWriter)
         End If
     End Sub
 
@@ -134,7 +152,7 @@ Public Class CMultiLeg
         mnOrderAction = CType(oReader.ReadInt16, IOrder.enuOrderAction)
         mdLastPrice = oReader.ReadDouble
         mfQuantity = oReader.ReadSingle
-        If mnSymbolType = enuSymbolType.enuOption Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
             moOption = New COption
             moOption.FromBinary(oReader)
         End If

@@ -24,6 +24,15 @@ Public Class CNotificationData
     Private msBroker As String
     Private moBrokerageDB As dao.Database
 
+    ''' <summary>
+    ''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+    ''' </summary>
+    Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
+        msBroker = sBroker
+        moBrokerageDB = oBrokerageDB
+        SetupQueryDefs()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim sProcName As String = String.Empty
 

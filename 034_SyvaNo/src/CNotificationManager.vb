@@ -86,6 +86,14 @@ Public Class CNotificationManager
     Private mlPositionInstance As Long
 #End Region
 
+    Public Sub New()
+        mcolBrokerNotify = New SortedList(Of String, SortedList(Of String, IBrokerEventsNotify))
+        mcolAccountNotify = New SortedList(Of String, SortedList(Of String, IAccountEventsNotify))
+        mcolOrderNotify = New SortedList(Of String, SortedList(Of String, IOrderEventsNotify))
+        mcolOrderNotificationNotify = New SortedList(Of String, SortedList(Of String, IOrderNotificationEventsNotify))
+        mcolPositionNotify = New SortedList(Of String, SortedList(Of String, IPositionEventsNotify))
+    End Sub
+
 #Region "Dispose"
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim sNAT As String = String.Empty

@@ -16,6 +16,11 @@ Public Class COrderCollection
     Private mcolOrders As Dictionary(Of String, IOrder)
     Private moOrdersLock As System.Threading.ReaderWriterLockSlim
 
+    Public Sub New()
+        mcolOrders = New Dictionary(Of String, IOrder)
+        moOrdersLock = New System.Threading.ReaderWriterLockSlim()
+    End Sub
+
 #Region "IOrderCollection Implementation"
 
 #Region "Public Indexer (C#) - Not available to VB/VBA Clients"
@@ -339,7 +344,7 @@ Public Class COrderCollection
                           (StrComp(IOrder.UnderlyerExchange, sExchange, CompareMethod.Text) = 0) AndAlso _
                           (IOrder.UnderlyerSymbolType = nSymbolType) AndAlso _
                           (IOrder.ExecutionDate >= dStartDate) AndAlso _
-                          (IOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.OE_EXECUTED) _
+                          (IOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted) _
                           Select IOrder).ToList
 
         Finally

@@ -32,6 +32,15 @@ Public Class COrderDatabase : Implements IDisposable
 #End Region
 
 #Region "IDisposable Implementation"
+    ''' <summary>
+    ''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+    ''' </summary>
+    Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
+        msBroker = sBroker
+        moBrokerageDB = oBrokerageDB
+        SetupQueryDefs()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim sNativeStack As String = String.Empty
 

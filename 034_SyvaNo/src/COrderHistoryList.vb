@@ -21,6 +21,11 @@ Public Class COrderHistoryList : Inherits MarshalByRefObject : Implements IOrder
     'Used to provide multi-threaded access to the list of orders.
     Private moOrdersLock As ReaderWriterLockSlim
 
+    Public Sub New()
+        mlistOrders = New List(Of IOrder)
+        moOrdersLock = New ReaderWriterLockSlim()
+    End Sub
+
 #Region "IOrderHistoryList Implementation"
 
 #Region "Modifiers"

@@ -9,6 +9,13 @@ Public Class COrderNotificationCollection
     Dim mbUseDateInKey As Boolean
 
     ''' <summary>
+    ''' bUseDateInKey makes the notification's date part of its key.
+    ''' </summary>
+    Public Sub New(ByVal bUseDateInKey As Boolean)
+        mbUseDateInKey = bUseDateInKey
+    End Sub
+
+    ''' <summary>
     ''' These hooks are empty, so inserts, sets and removals go through without checks, and OnGet
     ''' hands back the stored value unchanged.
     ''' </summary>

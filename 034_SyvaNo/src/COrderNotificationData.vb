@@ -29,6 +29,15 @@ Public Class COrderNotificationData
     ''' </summary>
     Private moBrokerageDB As dao.Database
 
+    ''' <summary>
+    ''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+    ''' </summary>
+    Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
+        msBroker = sBroker
+        moBrokerageDB = oBrokerageDB
+        SetupQueryDefs()
+    End Sub
+
 #Region " IDisposable interface implementation "
 
     Public Overloads Sub Dispose() _

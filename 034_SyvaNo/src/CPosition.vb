@@ -57,6 +57,15 @@ Public Class CPosition
 
 #End Region 'Private Member Variables
 
+    ''' <summary>
+    ''' Strings start empty, as CompareTo expects, and the fills as an empty array.
+    ''' </summary>
+    Public Sub New()
+        msManagerID = "" : msAccountName = "" : msSymbol = "" : msCountry = "" : msExchange = ""
+        msUnderlyerSymbol = "" : msUnderlyerCountry = "" : msUnderlyerExchange = "" : msMemo = ""
+        matTransactions = New IPosition.TypePositionTransaction() {}
+    End Sub
+
 
 #Region " Public Interfaces "
 
@@ -259,7 +268,7 @@ Public Class CPosition
 
         ' The option is cloned only when SymbolType is Option. For any other type the copy has
         ' no contract, even if this position holds one.
-        If mnSymbolType = enuSymbolType.Option Then oCopy.OptionContract = moOption.Clone
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then oCopy.OptionContract = moOption.Clone
 
         Clone = oCopy
     End Function
@@ -317,11 +326,63 @@ Public Class CPosition
 
         ' An existing contract object is reused and overwritten. One is created only when none
         ' exists yet.
-        If mnSymbolType = enuSymbolType.Option Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
             If moOption Is Nothing Then moOption = New COption
             moOption.CopyProperties(oPositionSource.OptionContract)
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes the fields in the order FromBinary reads them back.
+    ''' </summary>
+    Private Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IPosition.ToBinary
+        CBinaryUtils.StringToBinary(msManagerID, oWriter)
+        CBinaryUtils.StringToBinary(msAccountName, oWriter)
+        CBinaryUtils.StringToBinary(msSymbol, oWriter)
+        CBinaryUtils.StringToBinary(msCountry, oWriter)
+        CBinaryUtils.StringToBinary(msExchange, oWriter)
+        oWriter.Write(CShort(mnSymbolType))
+        CBinaryUtils.StringToBinary(msUnderlyerSymbol, oWriter)
+        CBinaryUtils.StringToBinary(msUnderlyerCountry, oWriter)
+        CBinaryUtils.StringToBinary(msUnderlyerExchange, oWriter)
+        oWriter.Write(CShort(mnUnderlyerSymbolType))
+        oWriter.Write(CShort(mnPeriodicity))
+        oWriter.Write(mnCompression)
+        oWriter.Write(mdBarEntryDate.ToOADate)
+        oWriter.Write(mdBarExitDate.ToOADate)
+        oWriter.Write(mdEntryDate.ToOADate)
+        oWriter.Write(mdExitDate.ToOADate)
+        oWriter.Write(mfCloseableQuantity)
+        oWriter.Write(mfPendingBuyQuantity)
+        oWriter.Write(mfPendingSellQuantity)
+        oWriter.Write(mdPriceFactor)
+        oWriter.Write(mdMargin)
+        oWriter.Write(mdEntryPrice)
+        oWriter.Write(mdExitPrice)
+        oWriter.Write(mdCurrentPL)
+        oWriter.Write(mdRealizedPL)
+        oWriter.Write(mdCurrentCommission)
+        oWriter.Write(mdLastPrice)
+        oWriter.Write(mnAdvisor)
+        CBinaryUtils.StringToBinary(msMemo, oWriter)
+
+        oWriter.Write(NumTransactions)
+        For Each oTransaction As IPosition.TypePositionTransaction In Transactions
+            CBinaryUtils.StringToBinary(oTransaction.sOrderNumber, oWriter)
+            oWriter.Write(oTransaction.dTransDate.ToOADate)
+            oWriter.Write(CShort(oTransaction.nOrderAction))
+            oWriter.Write(CShort(oTransaction.nOrderType))
+            oWriter.Write(oTransaction.fQuantity)
+            oWriter.Write(oTransaction.dPrice)
+            oWriter.Write(oTransaction.dCommission)
+            oWriter.Write(oTransaction.dAmount)
+            oWriter.Write(oTransaction.bMultiLeg)
+        Next
+
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
+            moOption.ToBinary(oWriter)
+        End If
     End Sub
 
     ''' <summary>
@@ -391,7 +452,7 @@ Public Class CPosition
 
         ' An option contract follows the fills only for option positions. Reading it for any
         ' other type would consume bytes that are not there.
-        If mnSymbolType = enuSymbolType.Option Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
             moOption = New COption
             moOption.FromBinary(oReader)
         End If

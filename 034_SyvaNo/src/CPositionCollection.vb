@@ -25,6 +25,11 @@ Public Class CPositionCollection
 	''' </summary>
 	''' <remarks></remarks>
 	Private moPositionsLock As ReaderWriterLockSlim
+
+	Public Sub New()
+		mcolPositions = New Dictionary(Of String, IPositionManager)
+		moPositionsLock = New ReaderWriterLockSlim()
+	End Sub
 #End Region
 
 	''' <summary>

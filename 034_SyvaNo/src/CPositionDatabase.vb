@@ -21,6 +21,15 @@ Public Class CPositionDatabase
     Private msBroker As String
     Private moBrokerageDB As dao.Database
 
+    ''' <summary>
+    ''' The tables of sBroker in oBrokerageDB; the stored delete queries are made again.
+    ''' </summary>
+    Public Sub New(ByVal sBroker As String, ByVal oBrokerageDB As dao.Database)
+        msBroker = sBroker
+        moBrokerageDB = oBrokerageDB
+        SetupQueryDefs()
+    End Sub
+
 #Region " IDisposable Interface "
     ''' <summary>
     ''' Only the reference is dropped; afterwards the methods that test moBrokerageDB exit early.

@@ -17,7 +17,29 @@ Public Class CPositionManager
 	Private msGrouping As String
 	Private mcolPositions As Dictionary(Of String, IPosition)
 
+	Public Sub New()
+		msID = "" : msAccountName = "" : msSymbol = "" : msCountry = "" : msExchange = "" : msGrouping = ""
+		mcolPositions = New Dictionary(Of String, IPosition)
+	End Sub
+
 #Region "Interface Implementation"
+	''' <summary>
+	''' Writes the header and the positions in the order FromBinary reads them back.
+	''' </summary>
+	Private Sub IPositionManager_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IPositionManager.ToBinary
+		CBinaryUtils.StringToBinary(msID, oWriter)
+		CBinaryUtils.StringToBinary(msAccountName, oWriter)
+		CBinaryUtils.StringToBinary(msSymbol, oWriter)
+		CBinaryUtils.StringToBinary(msCountry, oWriter)
+		CBinaryUtils.StringToBinary(msExchange, oWriter)
+		oWriter.Write(CShort(mnSymbolType))
+
+		oWriter.Write(mcolPositions.Count)
+		For Each oPosition As IPosition In mcolPositions.Values
+			oPosition.ToBinary(oWriter)
+		Next
+	End Sub
+
 	Private Sub IPositionManager_FromBinary(ByVal oReader As System.IO.BinaryReader) Implements IPositionManager.FromBinary
 		Dim nIndex As Integer
 		Dim nCount As Integer
@@ -257,7 +279,7 @@ Public Class CPositionManager
 		' stock formula.
 		For Each oPosition In mcolPositions.Values
 			If oPosition.AggregateQuantity <> 0.0# And oPosition.LastPrice > 0.0# Then
-				If oPosition.SymbolType = enuSymbolType.Future OrElse oPosition.SymbolType = enuSymbolType.FutureOption OrElse oPosition.SymbolType = enuSymbolType.FX Then
+				If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
 					IPositionManager_AllPositionsValue += CalcMarginBasedOpenPL(oPosition, oPosition.LastPrice, oPosition.AggregateQuantity, oOTUtility, oDataManager)
 				Else
 					IPositionManager_AllPositionsValue += CalcStocksOpenPL(oPosition.AggregateQuantity, oPosition.LastPrice)
@@ -271,7 +293,7 @@ Public Class CPositionManager
 
 		For Each oPosition In mcolPositions.Values
 			If oPosition.AggregateQuantity > 0.0# And oPosition.LastPrice > 0.0# Then
-				If oPosition.SymbolType = enuSymbolType.Future OrElse oPosition.SymbolType = enuSymbolType.FutureOption OrElse oPosition.SymbolType = enuSymbolType.FX Then
+				If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
 					IPositionManager_LongPositionsValue += CalcMarginBasedOpenPL(oPosition, oPosition.LastPrice, oPosition.AggregateQuantity, oOTUtility, oDataManager)
 				Else
 					IPositionManager_LongPositionsValue += CalcStocksOpenPL(oPosition.AggregateQuantity, oPosition.LastPrice)
@@ -286,7 +308,7 @@ Public Class CPositionManager
 		For Each oPosition In mcolPositions.Values
 			' Short quantities are passed with their negative sign.
 			If oPosition.AggregateQuantity < 0.0# And oPosition.LastPrice > 0.0# Then
-				If oPosition.SymbolType = enuSymbolType.Future OrElse oPosition.SymbolType = enuSymbolType.FutureOption OrElse oPosition.SymbolType = enuSymbolType.FX Then
+				If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
 					IPositionManager_ShortPositionsValue += CalcMarginBasedOpenPL(oPosition, oPosition.LastPrice, oPosition.AggregateQuantity, oOTUtility, oDataManager)
 				Else
 					IPositionManager_ShortPositionsValue += CalcStocksOpenPL(oPosition.AggregateQuantity, oPosition.LastPrice)

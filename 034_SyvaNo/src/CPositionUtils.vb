@@ -28,7 +28,7 @@ Public Class CPositionUtils
 				If nCtr + 1 <= oPosition.NumTransactions - 1 Then
 					oTransaction = oPosition.Transactions(nCtr + 1)
 
-					If oPosition.SymbolType = enuSymbolType.Future Then
+					If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
 						oPosition.RealizedPL += CalcFuturesReturn(oEarliestTransaction.fQuantity, oTransaction.dPrice, oEarliestTransaction.dPrice, oPosition.PriceFactor)
 					Else
 						oPosition.RealizedPL += CalcStocksReturn(oEarliestTransaction.fQuantity, oTransaction.dPrice, oEarliestTransaction.dPrice)
@@ -38,7 +38,7 @@ Public Class CPositionUtils
 
 			' CurrentPL is measured from the last transaction's price to dLastPrice.
 			oPosition.LastPrice = dLastPrice
-			If oPosition.SymbolType = enuSymbolType.Future Then
+			If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
 				oPosition.CurrentPL = CalcFuturesReturn(oEarliestTransaction.fQuantity, dLastPrice, oEarliestTransaction.dPrice, oPosition.PriceFactor)
 			Else
 				oPosition.CurrentPL = CalcStocksReturn(oEarliestTransaction.fQuantity, dLastPrice, oEarliestTransaction.dPrice)

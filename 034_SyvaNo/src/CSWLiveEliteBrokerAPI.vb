@@ -479,9 +479,9 @@ Public Class CSWLiveEliteBrokerAPI
 
     Private Function IsValidEliteSymbolType(ByVal nSymbolType As enuSymbolType) As Boolean
         Select Case nSymbolType
-            Case enuSymbolType.Equity_Or_ETP
+            Case enuSymbolType.enuSymbolTypeStock
                 Return True
-            Case enuSymbolType.OPTION
+            Case enuSymbolType.enuSymbolTypeOption
                 Return True
             Case Else
                 Return False

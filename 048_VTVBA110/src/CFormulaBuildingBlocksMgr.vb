@@ -1241,11 +1241,11 @@ Public Class CFormulaBuildingBlocksMgr
                 Select Case afValues(4)
                     ' A value matching none of these leaves sShortName as passed in, and True is
                     ' still returned.
-                    Case CIndGapCounter.enuDirection.Lower
+                    Case VTIndi110.CGapCounter.enuGapMethod.enuGapDown
                         sShortName = "GapCounterDown"
-                    Case CIndGapCounter.enuDirection.Upper
+                    Case VTIndi110.CGapCounter.enuGapMethod.enuGapUp
                         sShortName = "GapCounterUp"
-                    Case CIndGapCounter.enuDirection.Both
+                    Case VTIndi110.CGapCounter.enuGapMethod.enuGapEither
                         sShortName = "GapCounter"
                 End Select
                 Return True

@@ -277,7 +277,7 @@ Public Class CNamedFormulaMgr
         sFormulaSymbol = ""
 
         'Retrieve Formula Name
-        nIndex = sFullPath.LastIndexOf("\"c) + 1
+        nIndex = sFullPath.LastIndexOfAny({"\"c, IO.Path.DirectorySeparatorChar}) + 1
         ' The name is the text after the last backslash, less the last four characters for
         ' ".txt". For example, "C:\App\VBA\Mod\MyRsi.txt" gives "MyRsi". The rule assumes a
         ' four-character extension.

@@ -98,7 +98,7 @@ Public NotInheritable Class CVBASystem
                  enuVBACompileProject.enuCompileDSSSignalRanks, _
                  enuVBACompileProject.enuCompileDSSMarketFilters, _
                  enuVBACompileProject.enuCompileTradeScopes, _
-                 enuVBACompileProject.enuCompileAlerts, _
+                 enuVBACompileProject.enuCompileStrategies, _
                  enuVBACompileProject.enuCompileLists
             Case Else
                 GetDelegate()

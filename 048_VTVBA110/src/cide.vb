@@ -289,7 +289,7 @@ Public Class CIDE
             End If
 
             ' Subscribers are told even when the ProgID is empty.
-            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step CType(-1, enumNotifyPriority)
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptDeleted(nType, sScriptID)
@@ -490,9 +490,10 @@ Public Class CIDE
                 sStack &= "FileName: " & sName & "; "
                 nLine = oFrame.GetFileLineNumber()
                 ' Generated line numbers are mapped back to script lines through the parser's
-                ' table. Lines not in the table are shown unchanged.
-                If colLineNumbers.ContainsKey(nLine) Then
-                    nLine = CInt(colLineNumbers.Item(nLine))
+                ' table, whose lines count from 0 on both sides. Lines not in the table are shown
+                ' unchanged.
+                If colLineNumbers.ContainsKey(nLine - 1) Then
+                    nLine = CInt(colLineNumbers.Item(nLine - 1)) + 1
                 End If
                 sStack &= "Line: " & CStr(nLine) & "; "
                 sStack = sStack & " Symbol :" & sSymbol & ";  "
@@ -573,6 +574,8 @@ Public Class CIDE
                 Throw New System.IO.DirectoryNotFoundException(TL("Directory '%1' does not exist!", modAppUtils.UserAppPath & VBA_DIRECTORY))
             End If
 
+            ' The plug-ins' SDK wrappers are built first, so that the scripts calling them parse.
+            modSDKWrapper.CompileSDKWrapper()
             bSuccess = CompileDLLs(nCompileType, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
 
             ' Delegates are rebound only for types whose compiled code is reached through compile
@@ -882,7 +885,7 @@ Public Class CIDE
         Dim sAssemblyVersion As String
 
         Dim sReferenceLinks As String =
-            "Microsoft.VisualBasic.dll,System.dll,System.Data.dll,System.Drawing.dll,System.Windows.Forms.dll,System.XML.dll,ZenveLor.dll,VTLanguage110.dll"
+            "Microsoft.VisualBasic.dll,System.dll,System.Data.dll,System.Drawing.dll,System.Windows.Forms.dll,System.XML.dll,ZenveLor.dll,VTLanguage110.dll,VTEditor110.dll"
 
         Dim sReferenceNameSpaces As String =
             "Microsoft.VisualBasic,System,System.Collections,System.Data,System.Diagnostics,System.Drawing,System.Windows.Forms,System.Drawing.Color,ZenveLor,VTLanguage110,VTLanguage110.Signal"
@@ -1487,7 +1490,7 @@ Public Class CIDE
             ' Subscribers are called from enuLast down to enuFirst, so enuLast subscribers run
             ' first. Within one priority they run in ascending id order, which is registration
             ' order because mcolNotify is a SortedList.
-            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step CType(-1, enumNotifyPriority)
                 For Each oScriptNotify In mcolNotify.Values
                     If oScriptNotify.VBAScriptNotifyPriority = nNotify Then
                         oScriptNotify.DelegatesUpdated(nCompileType)
@@ -1526,7 +1529,7 @@ Public Class CIDE
 
             ' All subscribers receive VBAScriptChanged before any of them receives the final call
             ' in the second pass below.
-            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step CType(-1, enumNotifyPriority)
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptChanged(anScriptType, asProgID)
@@ -1534,7 +1537,7 @@ Public Class CIDE
                 Next oNotify
             Next nNotify
 
-            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
+            For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step CType(-1, enumNotifyPriority)
                 For Each oNotify In mcolNotify.Values
                     If oNotify.VBAScriptNotifyPriority = nNotify Then
                         oNotify.VBAScriptChangedFinalCall()
@@ -2107,8 +2110,8 @@ Public Class CIDE
                 ' List folders would otherwise match through the project-name test, so list
                 ' scripts are typed only by their directive.
                 If nScriptType <> enumVBAScriptType.enuTechFormula Then     'Skip List scripts for this comparison.
-                    If StrComp("\" & sDirectory, GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sDirectory), CompareMethod.Text) = 0 OrElse _
-    StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sTypeDirectory), CompareMethod.Text) = 0 Then
+                    If StrComp("\" & sDirectory, GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse IsSamePath(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sDirectory)) OrElse _
+    IsSamePath(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & GetScriptDirectory(nScriptType, sTypeDirectory)) Then
 
                         Return nScriptType
                     End If
@@ -2118,7 +2121,7 @@ Public Class CIDE
             '=======
             'TempDir is project dependant. Can't be recognized by directory.
             '=======
-            If StrComp(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then
+            If IsSamePath(System.IO.Path.GetDirectoryName(sPath), sScriptDirectory & VBA_TEMPDIRECTORY) Then
                 Return enumVBAScriptType.enuInvalid
             End If
 
@@ -2299,7 +2302,7 @@ Public Class CIDE
 
                 asProjectDirs = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY)
                 For nCount = 0 To asProjectDirs.Length - 1
-                    If StrComp(asProjectDirs(nCount), modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then Continue For
+                    If IsSamePath(asProjectDirs(nCount), modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY) Then Continue For
                     asTemp = GetScriptFiles(asProjectDirs(nCount), True)
                     ReDim Preserve asReturn(nIndex + asTemp.Length - 1)
                     For nIndex2 As Integer = 0 To asTemp.Length - 1
@@ -2657,7 +2660,7 @@ Public Class CIDE
 
         sProjectRoot = modAppUtils.UserAppPath & VBA_DIRECTORY
         For nScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuQuickIndicator
-            If StrComp(sDirectory, sProjectRoot & GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 Then Return True
+            If IsSamePath(sDirectory, sProjectRoot & GetScriptDirectory(nScriptType, "")) Then Return True
         Next nScriptType
 
         Return False
@@ -2673,11 +2676,11 @@ Public Class CIDE
 
         sProjectRoot = modAppUtils.UserAppPath & VBA_DIRECTORY
         For nScriptType = enumVBAScriptType.enuIndicator To enumVBAScriptType.enuQuickIndicator
-            If StrComp(sDirectory, sProjectRoot & GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 Then Return True
+            If IsSamePath(sDirectory, sProjectRoot & GetScriptDirectory(nScriptType, "")) Then Return True
         Next nScriptType
-        If StrComp(sDirectory, modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY, CompareMethod.Text) = 0 Then Return True
-        If StrComp(sDirectory, sProjectRoot & VBA_STRATEGIES, CompareMethod.Text) = 0 Then Return True
-        If StrComp(sDirectory, sProjectRoot & VBA_LISTS, CompareMethod.Text) = 0 Then Return True
+        If IsSamePath(sDirectory, modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY) Then Return True
+        If IsSamePath(sDirectory, sProjectRoot & VBA_STRATEGIES) Then Return True
+        If IsSamePath(sDirectory, sProjectRoot & VBA_LISTS) Then Return True
 
         Return False
     End Function
@@ -3216,7 +3219,7 @@ Public Class CIDE
                 sScriptID = GetVBAProgID(sFileName, nType)
                 If sScriptID = String.Empty Then Return False
 
-                For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step -1
+                For nNotify = enumNotifyPriority.enuHighest1 To enumNotifyPriority.enuLowest Step CType(-1, enumNotifyPriority)
                     For Each oNotify In mcolNotify.Values
                         If oNotify.VBAScriptNotifyPriority = nNotify Then
                             oNotify.VBAScriptDeleted(nType, sScriptID)

@@ -946,9 +946,9 @@ Public Class frmIDE
                 ' A folder is hidden if it is a script-type folder, the Temp folder, or an
                 ' ancestor of a script-type folder. StartsWith is case-sensitive, unlike the
                 ' StrComp tests.
-                bSkip = bSkip OrElse StrComp(sSkipDirs(nCounter), sAppTemp & CIDE.GetScriptDirectory(nScriptType, ""), CompareMethod.Text) = 0 OrElse _
-                     StrComp(sSkipDirs(nCounter), sAppTemp & "\Temp", CompareMethod.Text) = 0 OrElse _
-                   (sAppTemp & CIDE.GetScriptDirectory(nScriptType, "")).StartsWith(sSkipDirs(nCounter) & "\")
+                bSkip = bSkip OrElse CIDE.IsSamePath(sSkipDirs(nCounter), sAppTemp & CIDE.GetScriptDirectory(nScriptType, "")) OrElse _
+                     CIDE.IsSamePath(sSkipDirs(nCounter), sAppTemp & "\Temp") OrElse _
+                   Path.GetFullPath(sAppTemp & CIDE.GetScriptDirectory(nScriptType, "")).StartsWith(Path.GetFullPath(sSkipDirs(nCounter)) & Path.DirectorySeparatorChar)
             Next nScriptType
 
             If Not bSkip Then

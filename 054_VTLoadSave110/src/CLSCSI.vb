@@ -576,7 +576,7 @@ Public Class CLSCSI
                         Exit Function
                     End If
                     ' Check for the Qmaster
-                    ValidPath = Len(Dir(sPath & "\qmaster", FileAttribute.Normal)) > 0
+                    ValidPath = Len(Dir(sPath & "\QMASTER", FileAttribute.Normal)) > 0
                 End If
 
             Catch exc As Exception
@@ -690,7 +690,7 @@ Public Class CLSCSI
         ' After a full loop nIndex equals nTotalRecords and nothing is trimmed. After an early
         ' exit nIndex is the number of filled slots, so ReDim to nIndex - 1 keeps that many bars,
         ' and that count is returned.
-        If nIndex < nTotalRecords - 1 Then
+        If nIndex < nTotalRecords Then
             ReDim Preserve adDate(nIndex - 1)
             ReDim Preserve afOpen(nIndex - 1)
 

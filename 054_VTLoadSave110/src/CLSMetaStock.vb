@@ -2442,6 +2442,7 @@ Public Class CLSMetaStock
         Next
 
     End Sub
+    Private oCLSCSI As CLSCSI
     Private Function GetCSILoadSave() As INSLoadSave
         If (oCLSCSI Is Nothing) Then
             oCLSCSI = New CLSCSI

@@ -159,7 +159,7 @@ Imports VelnoMex
     Private ReadOnly Property INSLoadSave_IsValidSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.FullPath
         Get
             ' Every symbol is claimed for this vendor without a lookup.
-            INSLoadSave_IsValidSymbol = Me.VendorName
+            INSLoadSave_IsValidSymbol = INSLoadSave_VendorName
         End Get
     End Property
 

@@ -461,10 +461,10 @@ Imports System.Globalization
 
         If mbHasHeader = True Then
             'Save the information for each column starting on the second column
-            i = FindFieldIndex(asFields, msHeaderLong(2), msHeaderShort(2))
-            o = FindFieldIndex(asFields, msHeaderLong(3), msHeaderShort(3))
-            n = FindFieldIndex(asFields, msHeaderLong(4), msHeaderShort(4))
-            p = FindFieldIndex(asFields, msHeaderLong(5), msHeaderShort(5))
+            p = FindFieldIndex(asFields, msHeaderLong(2), msHeaderShort(2))
+            i = FindFieldIndex(asFields, msHeaderLong(3), msHeaderShort(3))
+            o = FindFieldIndex(asFields, msHeaderLong(4), msHeaderShort(4))
+            n = FindFieldIndex(asFields, msHeaderLong(5), msHeaderShort(5))
             r = FindFieldIndex(asFields, msHeaderLong(6), msHeaderShort(6))
             q = FindFieldIndex(asFields, msHeaderLong(7), msHeaderShort(7))
         Else
@@ -1084,6 +1084,7 @@ Imports System.Globalization
         ReDim asFields(0 To mnFieldCount - 1)
 
         collAlreadyExists = New Collections.ArrayList
+        moValidField = New Collections.ArrayList
 
 
         ' Each column gets a single slot, which is enough for the header name only.

@@ -40,6 +40,8 @@ Public Class frmFileImportData
             moTradePeriodMgr = oTradePeriodMgr
             InitCmbTimeZone()
             InitCmbExchange()
+            InitCmbPeriodicity()
+            InitCmbSymbolType()
             moDPMgr = oDpMgr
             cmbCountry.SelectedIndex = cmbCountry.FindString("US - UNITED STATES")
             mbValidData = True
@@ -578,7 +580,7 @@ Public Class frmFileImportData
 
 #End Region
 
-    Private Sub optSingleFile_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optSingleFile_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optSingleFile.CheckedChanged
 
         Dim sSource As String = ""
 
@@ -591,7 +593,7 @@ Public Class frmFileImportData
 
     End Sub
 
-    Private Sub optMultipleFiles_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub optMultipleFiles_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles optMultipleFiles.CheckedChanged
 
         Dim sSource As String = ""
 
@@ -691,7 +693,7 @@ Public Class frmFileImportData
 
     End Sub
 
-    Private Sub frmFileImportData_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmFileImportData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim sSource As String = ""
 

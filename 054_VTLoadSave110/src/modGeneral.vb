@@ -4,9 +4,20 @@ Imports ADOX
 
 Module modGeneral
 
-    Public gsPath As String
+    ''' <summary>
+    ''' The program folder, without a trailing separator: the providers append \Dlls\Vendors.otd
+    ''' and their database files to it.
+    ''' </summary>
+    Public gsPath As String = VelnoMex.modAppUtils.AppPath
     Public goMouse As INSMouse
-    Public goTZMgr As INSTimeZoneMgr
+    ''' <summary>
+    ''' The program's time zone manager, which its trade period manager holds.
+    ''' </summary>
+    Public ReadOnly Property goTZMgr As INSTimeZoneMgr
+        Get
+            Return If(VelnoMex.modUtilityMain.goTradePeriodMgr Is Nothing, Nothing, VelnoMex.modUtilityMain.goTradePeriodMgr.TimeZoneMgr)
+        End Get
+    End Property
 
     Public goAsciiEnconding As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding
 

@@ -31,8 +31,8 @@ Imports VTReportingEngine110
 		Const a_sEMPTY_DESCRIPTION As String = ""
 		' A cleared slot reports this direction, so direction alone does not show whether a slot
 		' is empty.
-		Const a_nEMPTY_DIRECTION As enuPatternDirection = enuPatternDirection.DNC_Bear_Yellow_Down_Small
-		Const a_nEMPTY_STRENGTH As enuPatternPower = enuPatternPower.None
+		Const a_nEMPTY_DIRECTION As enuPatternDirection = enuPatternDirection.enuShortCurrent
+		Const a_nEMPTY_STRENGTH As enuPatternPower = enuPatternPower.enuPatternPowerOff
 		Dim sVTNativeStack As String = String.Empty
 
 		' The filter runs before the stack unwinds, the only point where GetExceptionPointers

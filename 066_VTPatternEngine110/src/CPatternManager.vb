@@ -116,6 +116,7 @@ Public Class CPatternManager
 
             goPatternMgr = Me
 
+            If goSecurity Is Nothing Then goSecurity = New CSecurity
             goSecurity.Initialize()
             gcolPatterns = New SortedList
 
@@ -210,7 +211,7 @@ Public Class CPatternManager
             ' CPRM3-authorized users.
             tSettings.bCPRM3 = True
 
-            tSettings.oPlotInfo = New CPlotTemplate(enuPlotType.enuPlotTypeCustom)
+            tSettings.oPlotInfo = New CPlotTemplate(enuPlotType.enuPlotTypePatterns)
             tSettings.oPlotInfo.Plottable = oPattern
             tSettings.oPlotInfo.ProgID = sPatternClass
 
@@ -562,7 +563,7 @@ Public Class CPatternManager
             oPlotMgr.PatternPlotSettings = tPlotSettings
 
             ' Add it to the graph.
-            oPlot.AddGraph(oPlotMgr, enuPCDChartZone.enuPCDChartZoneLow)
+            oPlot.AddGraph(oPlotMgr, enuPCDChartZone.enuChartZonePricePlot)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSave)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSave, False)
@@ -598,7 +599,7 @@ Public Class CPatternManager
                 ReDim oPatternInfo(oDP.NumRec - 1)
 
                 ' Cycle thorugh each strength
-                For nStrength = enuPatternPower.enuPatternPowerOneStar To enuPatternPower.enuPatternPowerFiveStar
+                For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
 
                     goProcess.DoEvents(True)
 
@@ -617,7 +618,7 @@ Public Class CPatternManager
                             ' and leave bars 1 to 3 Nothing. A result that is not end-type assigns
                             ' no bars.
                             Do While (y >= 0 AndAlso oDP.Date(y) >= atResults(x).dEndDate) And _
-                                    atResults(x).nType = CPatternBase.enuPatternType.enuPatternTypeEnd
+                                    atResults(x).nType = CPatternBase.enuPatternType.enuPatternFormed
                                 ' Check if there is a pattern already here.
                                 If oPatternInfo(y) Is Nothing Then oPatternInfo(y) = New CPatternInfo
 
@@ -690,12 +691,12 @@ Public Class CPatternManager
 
             ' Get all patterns based upon the realistic expectation filter.
             atResults = moResults.LoadResults(oDP.Date(nStartRec), oDP.Date(nEndRec), _
-                                                enuPatternPower.enuPatternPowerOneStar, oDP)
+                                                enuPatternPower.enuPatternPower1, oDP)
             ' Loaded once at one-star; each strength is then checked by ValidFinalPattern.
             If atResults Is Nothing OrElse atResults.Length = 0 Then Return
 
             ' Loop through the different strengths and pick the most recently formed.
-            For nStrength = enuPatternPower.enuPatternPowerOneStar To enuPatternPower.enuPatternPowerFiveStar
+            For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
 
                 ' Find the most recent pattern formed of this type.
                 For x = atResults.Length - 1 To 0 Step -1
@@ -794,7 +795,7 @@ Public Class CPatternManager
         End If
 
         ' Flag O Fractal chart patterns
-        bValid = bValid And (tResult.nType = CPatternBase.enuPatternType.enuPatternTypeEnd)
+        bValid = bValid And (tResult.nType = CPatternBase.enuPatternType.enuPatternFormed)
 
         ' Make sure strength criteria met.
         bValid = bValid And (tResult.nStrength >= nStrength)
@@ -1272,7 +1273,7 @@ SKIP_SAVE:
 
             If moResults Is Nothing Then Return 0
 
-            Return moResults.LoadResults(sPatternDesc, nStrength, CPatternBase.enuPatternType.enuPatternTypeEnd, _
+            Return moResults.LoadResults(sPatternDesc, nStrength, CPatternBase.enuPatternType.enuPatternFormed, _
                                         nPeriodicity, nCompression, asSymbol, asCountry, asExchange, _
                                         anSymbolType, adStartDate, adEndDate, asKeys, oKeys)
 
@@ -1292,7 +1293,7 @@ SKIP_SAVE:
 
             Dim oKeys As ArrayList
 
-            moResults.LoadResults("", enuPatternPower.enuPatternPowerOneStar, CPatternBase.enuPatternType.enuPatternTypeEnd, _
+            moResults.LoadResults("", enuPatternPower.enuPatternPower1, CPatternBase.enuPatternType.enuPatternFormed, _
                                 nPeriodicity, nCompression, Nothing, Nothing, Nothing, Nothing, Nothing, _
                                 Nothing, Nothing, oKeys)
 
@@ -1454,7 +1455,7 @@ SKIP_SAVE:
 
             atPatternInfo(x) = New CPatternSettings
             With atPatternInfo(x)
-                .oPlotInfo = New CPlotTemplate(enuPlotType.enuPlotTypeCustom)
+                .oPlotInfo = New CPlotTemplate(enuPlotType.enuPlotTypePatterns)
 
                 sClass = gcolPatterns.GetKey(x)
                 If sClass.IndexOf(";") >= 0 Then
@@ -1506,14 +1507,14 @@ SKIP_SAVE:
                     ' Sub-patterns missing from the ini default to enabled, shown and all terms.
                     oSubPattern.Enabled = oIni.LoadData(sSubSection, "Enabled", True)
                     oSubPattern.DisplayInFL = oIni.LoadData(sSubSection, "DisplayInFL", True)
-                    oSubPattern.PatternTerm = oIni.LoadData(sSubSection, "Term", CPatternPlotManager.enuPatternTerm.enuTermAll)
+                    oSubPattern.PatternTerm = oIni.LoadData(sSubSection, "Term", CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
                     .colSubPatterns.Add(oSubPattern.PatternCode, oSubPattern)
                 Next y
 
                 ' Enabled defaults to False. It is read from the Patterns_ section named by the
                 ' display name with no type prefix, the same place EditSettings writes it.
                 .bEnabled = oIni.LoadData("Patterns_" & sPatternName, "Enabled", False)
-                .nPatternTerm = oIni.LoadData(sType & sPatternID, "Term", CPatternPlotManager.enuPatternTerm.enuTermAll)
+                .nPatternTerm = oIni.LoadData(sType & sPatternID, "Term", CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
                 .bDisplayInFL = oIni.LoadData(sType & sPatternID, "DisplayInFL", True)
                 .bCPRM3 = tPattern.CPRM3
 
@@ -1629,11 +1630,11 @@ SKIP_SAVE:
         Try
 
             Select Case nTerm
-                Case enuTerm.enuTermST
+                Case enuTerm.enuTermShort
                     Return mbFibonacciST
-                Case enuTerm.enuTermMT
+                Case enuTerm.enuTermMedium
                     Return mbFibonacciMT
-                Case enuTerm.enuTermLT
+                Case enuTerm.enuTermLong
                     Return mbFibonacciLT
                 ' Any term other than ST, MT or LT reports False.
                 Case Else
@@ -1778,7 +1779,7 @@ SKIP_SAVE:
         If matPatternInfo(nPatternIndex).bCustom Then
             ' Custom patterns always get the highest strength.
             For x = 0 To atResults.Length - 1
-                atResults(x).nStrength = enuPatternPower.enuPatternPowerFiveStar
+                atResults(x).nStrength = enuPatternPower.enuPatternPower5
             Next x
         Else
             ' Without classification rows, the strengths already in atResults are left as they
@@ -1798,7 +1799,7 @@ SKIP_SAVE:
 
             ' Compute the final strength of each pattern.
             For x = 0 To atResults.Length - 1
-                atResults(x).nStrength = enuPatternPower.enuPatternPowerOneStar
+                atResults(x).nStrength = enuPatternPower.enuPatternPower1
                 ' The SortedList indexer returns Nothing for a missing key, so a pattern key with
                 ' no classification row stays at one star.
                 oStrength = matPatternInfo(nPatternIndex).colStrength(atResults(x).sPatternKey)
@@ -1849,7 +1850,7 @@ SKIP_SAVE:
                 Dim fWDD As Single, x As Integer, nBarsPerYear As Integer, oDPEx As IOTDP
                 Dim oPData As IProfitData, tProfit As VelnoMex.modProfit.TypeProfit
 
-                If nDirection = VelnoMex.modSignals.enuSigSign.enuSigSignNone Then Return
+                If nDirection = VelnoMex.modSignals.enuSigSign.enuNone Then Return
 
                 oDPEx = oDP
                 nBarsPerYear = oDPEx.TradePeriodPC.NumBarsPerYear
@@ -1867,7 +1868,7 @@ SKIP_SAVE:
                 For x = nEntryRec + 1 To nExitRec
 
                     ' Save the maximum "drawdown" from the entry price within this trade.
-                    If nDirection = VelnoMex.modSignals.enuSigSign.enuSigSignUp Then
+                    If nDirection = VelnoMex.modSignals.enuSigSign.enuLong Then
                         ' Worst adverse move against the entry close, in percent and never
                         ' negative. Example: a long entry close of 50 and a later low of 47 give
                         ' 6. Shorts use highs instead.
@@ -1905,14 +1906,14 @@ SKIP_SAVE:
         nDefined = New VTStops110.CStops_NextPivotPoint
         nSystem = New VTStops110.CStops_NextPivotPoint
 
-        nNextPivot.Term = enuTerm.enuTermST
-        nDefined.Term = enuTerm.enuTermMT
-        nSystem.Term = enuTerm.enuTermLT
+        nNextPivot.Term = enuTerm.enuTermShort
+        nDefined.Term = enuTerm.enuTermMedium
+        nSystem.Term = enuTerm.enuTermLong
 
         ' Set to match exit defaults.
-        nDefined.EntryCalcOption = INSStops.enuEntryCalcOptions.enuEntryCalcOnExitDate
+        nDefined.EntryCalcOption = INSStops.enuEntryCalcOptions.enuHighLow
         nDefined.UseClosePrice = True
-        nDefined.Unit = enuPriceUnit.enuPriceUnitPCT
+        nDefined.Unit = enuPriceUnit.enuPriceUnitPercent
 
         Try
 
@@ -1959,7 +1960,7 @@ SKIP_SAVE:
                     .nExitRec = tExit.nExitBar
                     ' Without a stop signal, the trade is valued as still open at the last bar's
                     ' close.
-                    If tExit.nSigExit <> enuStops.enuStopsNone Then
+                    If tExit.nSigExit <> CType(0, enuStops) Then
                         fExitPrice = oDP.Close(.nExitRec)
                     Else
                         ' Exit on the long term exit as if it is still the last pattern.
@@ -1974,7 +1975,7 @@ SKIP_SAVE:
                     .nBars = .nExitRec - .nEntryRec
 
                     ' Reset the exit flag if it was one idnicating a pivot stop.
-                    tExit.nSigExit = enuStops.enuStopsNone
+                    tExit.nSigExit = CType(0, enuStops)
 
                     ' Set values in the pattern result to these profit stats.
                     atPatternResult(x).fProfit = .fProfit
@@ -2017,7 +2018,7 @@ SKIP_SAVE:
             ' Compute the final strength of each pattern.
             For y = 0 To atResults.Length - 1
 
-                atResults(y).nStrength = enuPatternPower.enuPatternPowerOneStar
+                atResults(y).nStrength = enuPatternPower.enuPatternPower1
 
                 If matPatternInfo(x).colStrength.ContainsKey(atResults(y).sPatternKey) Then
                     For z = 0 To 4
@@ -2091,7 +2092,7 @@ SKIP_SAVE:
         ' Check for basic pattern data.
         If moBasicDB IsNot Nothing Then
             bBasic = True
-            Using oRS As System.Data.OleDb.OleDbDataReader = moBasicDB.GetDataReader(sSQL)
+            Using oRS As OleDb.OleDbDataReader = moBasicDB.GetDataReader(sSQL)
                 If oRS.Read Then oID = moBasicDB
             End Using
         End If
@@ -2100,7 +2101,7 @@ SKIP_SAVE:
         sSQL = sSQL & " And [CPRM3] = " & bCPRM3
         If oID Is Nothing OrElse bCPRM3 Then
             If moPRCMDB IsNot Nothing Then
-                Using oRS As System.Data.OleDb.OleDbDataReader = moPRCMDB.GetDataReader(sSQL)
+                Using oRS As OleDb.OleDbDataReader = moPRCMDB.GetDataReader(sSQL)
                     If oRS.Read Then
                         oID = moPRCMDB
                         bBasic = False

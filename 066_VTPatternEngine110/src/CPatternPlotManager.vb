@@ -321,7 +321,7 @@ Public Class CPatternPlotManager
         Try
             ' Only the chart zone is supported. Any other ID raises ApplicationException.
             Select Case CType(nPropID, enuGraphProp)
-                Case enuGraphProp.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = mnChartZone
                 Case Else
                     Throw New ApplicationException("Invalid signal property: " & CType(nPropID, enuGraphProp).ToString)
@@ -336,7 +336,7 @@ Public Class CPatternPlotManager
 
         Try
             Select Case CType(nPropID, enuGraphProp)
-                Case enuGraphProp.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     mnChartZone = CType(Value, enuPCDChartZone)
                 Case Else
                     Throw New ApplicationException("Invalid signal property: " & CType(nPropID, enuGraphProp).ToString)
@@ -388,7 +388,7 @@ Public Class CPatternPlotManager
             Dim sNativeSig As String = String.Empty
 
             Try
-                Type = enuGraphType.enuPatternPlotManagerGraph
+                Type = enuGraphType.enuGraphTypePatternAssistant
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeSig)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeSig, False)
             End Try
@@ -710,7 +710,7 @@ Public Class CPatternPlotManager
                                             ' with direction -1. Every other result goes over the
                                             ' high with -4. Drawing and hit testing only test for
                                             ' -1, so any other value means above the bar.
-                                            If tResult.nDirection = CPatternBase.enuSignalSign.enuSignalSignBullish Then
+                                            If tResult.nDirection = CPatternBase.enuSignalSign.enuLong Then
                                                 fPrice = CType(moDP, CNSDPBase).Low(nEndDateRec)
                                                 nDirection = -1
                                             Else
@@ -838,11 +838,11 @@ Public Class CPatternPlotManager
 
         sGraphName = MakeGraphName(sPatternName, sPatternKey, dStartDate)
 
-        oSystemPlot = moGraphManager.CreateSystemPlot(oDP, CType(oDP, CNSDPBase).Periodicity, CType(oDP, CNSDPBase).Compression, "", sGraphName, enuPlotType.enuGGraphPlot, sProgID, Me)
+        oSystemPlot = moGraphManager.CreateSystemPlot(oDP, CType(oDP, CNSDPBase).Periodicity, CType(oDP, CNSDPBase).Compression, "", sGraphName, enuPlotType.enuPlotTypePatterns, sProgID, Me)
         oSystemPlot.Terminate(False)
 
         oSystemPlot.ProgID = sProgID
-        oSystemPlot.Initialize(Me, oDP, CType(oDP, CNSDPBase).Periodicity, CType(oDP, CNSDPBase).Compression, "", enuPlotType.enuGGraphPlot, enuPCDChartZone.enuPCDChartZoneAbsolute)
+        oSystemPlot.Initialize(Me, oDP, CType(oDP, CNSDPBase).Periodicity, CType(oDP, CNSDPBase).Compression, "", enuPlotType.enuPlotTypePatterns, enuPCDChartZone.enuChartZonePricePlot)
 
         oSystemPlot.Name = sGraphName
 
@@ -1051,7 +1051,7 @@ Public Class CPatternPlotManager
             If Not matAssistantInfo(nLoopRec2) Is Nothing Then
                 tLocalAssistInfo = matAssistantInfo(nLoopRec2)
                 For nLoopPattern As Integer = 0 To tLocalAssistInfo.Length - 1
-                    If tLocalAssistInfo(nLoopPattern).nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                    If tLocalAssistInfo(nLoopPattern).nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                         'dont turn off the bullets in designer because only the scratchpad
                         'pattern list will show in the designer.
                         If mtPlotSettings.sPatternKey Is Nothing OrElse mtPlotSettings.sPatternKey.Length = 0 Then
@@ -1158,7 +1158,7 @@ Public Class CPatternPlotManager
                     tAssistInfo = tAssist(nLoop2)
 
                     'dont compare alerts that are senior. where no pattern result.
-                    If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                    If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                         If StrComp(tAssistInfo.sPatternName, tAssistToCheck.sPatternName, CompareMethod.Text) = 0 Then
                             Return (tAssistInfo.nEndTBO = tAssistToCheck.nEndTBO)
                         End If
@@ -1181,7 +1181,7 @@ Public Class CPatternPlotManager
             tAssistInfo = atRecent(nLocalLoop)
 
             'dont compare alerts that are senior. where no pattern result.
-            If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+            If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                 If StrComp(tAssistInfo.sPatternKey, sPatternKey, CompareMethod.Text) = 0 And _
                     tAssistInfo.dStartDate = dStartDate And _
                     tAssistInfo.dEndDate = dEndDate Then
@@ -1259,7 +1259,7 @@ Public Class CPatternPlotManager
                 If Not matAssistantInfo(nLoopRec) Is Nothing Then
                     For nLoopPattern As Integer = 0 To matAssistantInfo(nLoopRec).Length - 1
                         With matAssistantInfo(nLoopRec)(nLoopPattern)
-                            If .nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                            If .nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
 
                                 'decide if we can display the assistant or not
                                 'based on the direction of the one where mouse is hovering.
@@ -1291,7 +1291,7 @@ Public Class CPatternPlotManager
                         With matAssistantInfo(nLoopRec)(nLoopPattern)
                             'if only most recent patterns selected...
                             If Not MostRecentFormed(matAssistantInfo(nLoopRec)(nLoopPattern), oLastPatternRec) Then
-                                If .nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                                If .nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
 
                                     'decide if we can display the assistant or not
                                     'based on the direction of the one where mouse is hovering.
@@ -1340,7 +1340,7 @@ Public Class CPatternPlotManager
             If mtPlotSettings.nAssistantVisibility <> enuPatternVisibility.enuPatternVisibilityMostRecent Then
 
                 For Each tAssist In matAssistantInfo(moActivePattern.EndRec)
-                    If tAssist.nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern And _
+                    If tAssist.nPatternType = CPatternBase.enuPatternType.enuPatternFormed And _
                     tAssist.nDirection = moActivePattern.Direction Then
                         ' With All visibility the pattern was already drawn by DrawFormedPatterns,
                         ' so only its text is added here.
@@ -1358,7 +1358,7 @@ Public Class CPatternPlotManager
                 For Each tAssist In matAssistantInfo(moActivePattern.EndRec)
                     ' In most-recent mode only entries among the bullets drawn in this pass count,
                     ' and their patterns are always drawn.
-                    If tAssist.nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern And _
+                    If tAssist.nPatternType = CPatternBase.enuPatternType.enuPatternFormed And _
                     tAssist.nDirection = moActivePattern.Direction AndAlso _
                                  MostRecentAssistant(tAssist.sPatternKey, tAssist.dStartDate, tAssist.dEndDate, atAssistRecent) Then
                         Call DrawPattern(tAssist.oPlot, fOri_X, fOri_Y, fWidth, fHeight, nStartRec, nEndRec)
@@ -1469,19 +1469,19 @@ Public Class CPatternPlotManager
         If fTBOsToRight < fTBOsToLeft Then
             'stick with left side.
             If fTBOsToRight < 200 Then
-                eAlign = enuTextFormat.enuRightJustify
+                eAlign = enuTextFormat.enuTextFormatRight
                 nScreenX = fLeftX
             Else
-                eAlign = enuTextFormat.enuLeftJustify
+                eAlign = enuTextFormat.enuTextFormatLeft
                 nScreenX = fRightX
             End If
         Else
             'go right!
             If fTBOsToLeft < 200 Then
-                eAlign = enuTextFormat.enuLeftJustify
+                eAlign = enuTextFormat.enuTextFormatLeft
                 nScreenX = fRightX
             Else
-                eAlign = enuTextFormat.enuRightJustify
+                eAlign = enuTextFormat.enuTextFormatRight
                 nScreenX = fLeftX
             End If
         End If
@@ -1500,7 +1500,7 @@ Public Class CPatternPlotManager
                 If Not matAssistantInfo(nLoopRec) Is Nothing Then
                     For nLoopPattern As Integer = 0 To matAssistantInfo(nLoopRec).Length - 1
                         With matAssistantInfo(nLoopRec)(nLoopPattern)
-                            If .nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                            If .nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                                 Call DrawPattern(.oPlot, fOri_X, fOri_Y, fWidth, fHeight, nStartRec, nEndRec)
                             End If
                         End With
@@ -1518,7 +1518,7 @@ Public Class CPatternPlotManager
                 If Not matAssistantInfo(nLoopRec) Is Nothing Then
                     For nLoopPattern As Integer = 0 To matAssistantInfo(nLoopRec).Length - 1
                         With matAssistantInfo(nLoopRec)(nLoopPattern)
-                            If .nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+                            If .nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                                 ' Matching is on name and term. The first, most recent occurrence
                                 ' is drawn and later repeats going backward are skipped.
                                 If MostRecentFormed(matAssistantInfo(nLoopRec)(nLoopPattern), oLastPatternRec) = False Then
@@ -1550,17 +1550,17 @@ Public Class CPatternPlotManager
                     With matAssistantInfo(nLoopRec)(nLoopPattern)
                         If .nFormRec >= nStartRec And .nFormRec <= nEndRec Then
                             Select Case .nPatternType
-                                Case CPatternBase.enuPatternType.enuPatternTypePattern
+                                Case CPatternBase.enuPatternType.enuPatternFormed
                                     'plot a forming pattern.
                                     If .nFormRec >= nStartRec And .nFormRec <= nEndRec And .nEndRec > nEndRec Then
                                         Call DrawPattern(.oPlot, fOri_X, fOri_Y, fWidth, fHeight, nStartRec, nEndRec)
                                     End If
-                                Case CPatternBase.enuPatternType.enuPatternTypeBreak
+                                Case CPatternBase.enuPatternType.enuPatternForming
                                     'plot a break that just occurred.
                                     If .nFormRec >= nStartRec And .nFormRec <= nEndRec And .nEndRec >= nEndRec Then
                                         Call DrawPattern(.oPlot, fOri_X, fOri_Y, fWidth, fHeight, nStartRec, nEndRec)
                                     End If
-                                Case CPatternBase.enuPatternType.enuPatternTypeRetraceHit
+                                Case CPatternBase.enuPatternType.enuPatternExpired
                                     'if we have a contact and the contact point was in the past for
                                     'a pattern, then plot a contact for that pattern.
                                     If .nEndRec >= nEndRec And .nFormRec <= nEndRec Then
@@ -1601,13 +1601,13 @@ Public Class CPatternPlotManager
         Dim tAssistInfo As TypeAssistantInfo
         Dim nLocalLoop As Integer
 
-        If tCompAssistInfo.nPatternType <> CPatternBase.enuPatternType.enuPatternTypePattern Then Exit Function
+        If tCompAssistInfo.nPatternType <> CPatternBase.enuPatternType.enuPatternFormed Then Exit Function
         If atRecent Is Nothing Then Exit Function
         For nLocalLoop = 0 To atRecent.Length - 1
             tAssistInfo = atRecent(nLocalLoop)
 
             'dont compare alerts that are senior. where no pattern result.
-            If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternTypePattern Then
+            If tAssistInfo.nPatternType = CPatternBase.enuPatternType.enuPatternFormed Then
                 If StrComp(tAssistInfo.sPatternName, tCompAssistInfo.sPatternName, CompareMethod.Text) = 0 And _
                     tAssistInfo.nTerm = tCompAssistInfo.nTerm Then
                     Return True
@@ -1635,14 +1635,14 @@ Public Class CPatternPlotManager
             Dim nLastLowRec As Integer
             Dim oPivots As CCalculationsBase
 
-            If mtPlotSettings.nPivotTerm = enuTerm.enuTermOff Then Exit Sub
+            If mtPlotSettings.nPivotTerm = enuTerm.enuTermNone Then Exit Sub
             If moDP Is Nothing OrElse CType(moDP, CNSDPBase).NumRec <= 0 Then Exit Sub
 
             'set up a system plot to represent the pivots
             moPivotPlot = SetupSystemPlot("PivotPoints", "None", CType(moDP, CNSDPBase).Date(0), "CPatternPlotManager", moDP)
 
             'get the high and low pivot records for the pivot term.
-            oPivots = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivots, mtPlotSettings.nPivotTerm, nWeights)
+            oPivots = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, mtPlotSettings.nPivotTerm, nWeights)
             ' Both arrays are read by data record, for records 0 to NumRec - 1. A value larger
             ' than the last one seen marks a newer pivot.
             nPivotHighRec = oPivots.ArrayIntegerData(0)

@@ -360,8 +360,8 @@ Friend Class CPatternResults
                             tResult.dEndDate <= dEndDate) And _
                                 (bCustom Or _
                                     tResult.nStrength >= nStrength Or _
-                                    tResult.nType = enuPatternType.Pattern_Bullish Or _
-                                    tResult.nType = enuPatternType.Pattern_Bearish) Then
+                                    tResult.nType = enuPatternType.enuPatternForming Or _
+                                    tResult.nType = enuPatternType.enuPatternExpired) Then
 
                     ReDim Preserve atPatternResults(nIndex)
                     atPatternResults(nIndex) = tResult

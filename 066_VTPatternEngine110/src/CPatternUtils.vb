@@ -43,15 +43,15 @@ Public Class CPatternUtils
 	''' Any sign other than positive or negative maps to neutral.
 	''' </summary>
 	Friend Shared Function DetermineDirection(ByVal nPatternDirection As ZenveLor.CPatternBase.enuSignalSign) As ZenveLor.enuPatternDirection
-           If nPatternDirection = ZenveLor.CPatternBase.enuSignalSign.enuSignalSignPositive Then
-               Return ZenveLor.enuPatternDirection.enuPatternDirectionLong
+           If nPatternDirection = ZenveLor.CPatternBase.enuSignalSign.enuLong Then
+               Return ZenveLor.enuPatternDirection.enuLongCurrent
 
-           ElseIf nPatternDirection = ZenveLor.CPatternBase.enuSignalSign.enuSignalSignNegative Then
-               Return ZenveLor.enuPatternDirection.enuPatternDirectionShort
+           ElseIf nPatternDirection = ZenveLor.CPatternBase.enuSignalSign.enuShort Then
+               Return ZenveLor.enuPatternDirection.enuShortCurrent
 
            End If
 
-		Return ZenveLor.enuPatternDirection.enuPatternDirectionNeutral
+		Return ZenveLor.enuPatternDirection.enuNone
 
 	End Function
 

@@ -78,12 +78,12 @@ Public Class CTesting
                     ' After this loop every line of the pattern is left at width 2, DotLine and
                     ' red.
                     InDataStore1.LineWidth(nLineIndex) = 2
-                    InDataStore1.LineStyle(nLineIndex) = ZenveLor.enuLineStyle.DotLine
+                    InDataStore1.LineStyle(nLineIndex) = ZenveLor.enuLineStyle.enuLineStyleDot
                     InDataStore1.LineColor(nLineIndex) = Color.Red
                     ' Colors are compared through ToArgb because Color equality also compares name
                     ' and known-color state. Under plain =, Color.Red and a red built from the
                     ' same ARGB value would differ.
-                    If (InDataStore1.LineWidth(nLineIndex) <> 2) Or (InDataStore1.LineStyle(nLineIndex) <> ZenveLor.enuLineStyle.DotLine) Or _
+                    If (InDataStore1.LineWidth(nLineIndex) <> 2) Or (InDataStore1.LineStyle(nLineIndex) <> ZenveLor.enuLineStyle.enuLineStyleDot) Or _
                         (InDataStore1.LineColor(nLineIndex).ToArgb <> Color.Red.ToArgb) Then
                         Log("One or more of the line properties in pattern '" & InDataStore1.ShortName & "' are not implemented correctly. LineIndex=(" & nLineIndex & ")")
                         nNumFailed += 1
@@ -181,7 +181,7 @@ Public Class CTesting
                         ' Create our data for this pattern test
                         '
                         oDP = oTestOT.GetDP
-                        oTestOT.CreateDataSet(nStartRec, oDP, nNumRec, ZenveLor.enuPeriodicity.Daily, 1, False)
+                        oTestOT.CreateDataSet(nStartRec, oDP, nNumRec, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False)
 
                         ' The message shows oDP.NumRec, the count the DP holds after
                         ' CreateDataSet, not the requested nNumRec.
@@ -309,7 +309,7 @@ Public Class CTesting
                             ' First create our data sets
                             '
                             oDP = oTestOT.GetDP
-                            oTestOT.CreateDataSet(nStartRec, oDP, nNumRec, ZenveLor.enuPeriodicity.Daily, 1, False)
+                            oTestOT.CreateDataSet(nStartRec, oDP, nNumRec, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False)
 
                             goProcess.ProcessMajor = "Finding patterns for '" & InDataStore1.ShortName & "' against bad data; Test(" & nTest & ") of (" & 4 & "); Dataset(" & nStartRec & "); NumRec(" & nNumRec & ")"
 
@@ -400,7 +400,7 @@ Public Class CTesting
                 ' The dataset is built once with 500 records and then shrunk in place by one
                 ' record per pass. After the loop, oDP holds fewer records than it started with.
                 oDP = oTestOT.GetDP
-                oTestOT.CreateDataSet(0, oDP, 500, ZenveLor.enuPeriodicity.Daily, 1, False)
+                oTestOT.CreateDataSet(0, oDP, 500, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False)
                 nStartNumRec = oDP.NumRec
                 ' i only bounds the number of passes, at most 499. NumRec falls by one each pass
                 ' along with i.
@@ -432,7 +432,7 @@ Public Class CTesting
                     ' no longer than oResultsPrev. Only pairs where both sides are Positive are
                     ' compared; other pairs never fail.
                     For y = 0 To oResults.Length - 1
-                        If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive Then
+                        If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                             bAreEqual = (oResults(y).CompareTo(oResultsPrev(y)) = 0)
                             If Not bAreEqual Then
                                 OutputDetailedAntiCheat1Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName)
@@ -534,7 +534,7 @@ Public Class CTesting
                         ' Create our data for this pattern test
                         '
                         oDP = oTestOT.GetDP
-                        oTestOT.CreateDataSet(nStartRec, oDP, 500, ZenveLor.enuPeriodicity.Daily, 1, False)
+                        oTestOT.CreateDataSet(nStartRec, oDP, 500, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False)
 
                         '
                         ' Now get the pattern results on this DP to test against
@@ -599,7 +599,7 @@ Public Class CTesting
                                             ' Results are paired by position after sorting with
                                             ' CResultsComparer. Only pairs where both sides are
                                             ' Positive are compared.
-                                            If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive Then
+                                            If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                                                 bAreEqual = (oResultsPrev(y).CompareTo(oResults(y)) = 0)
                                                 If Not bAreEqual Then
                                                     OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
@@ -638,7 +638,7 @@ Public Class CTesting
                                         Array.Sort(oResults, New CResultsComparer)
 
                                         For y = 0 To i
-                                            If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.Positive Then
+                                            If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                                                 bAreEqual = (oResultsPrev(y).CompareTo(oResults(y)) = 0)
                                                 If Not bAreEqual Then
                                                     OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
@@ -841,7 +841,7 @@ Public Class CTesting
     Private Function GetDPs(ByVal oTestOT As ZenveLor.IOTTesting) As ZenveLor.IOTDP()
         Dim oDPs() As ZenveLor.IOTDP = Nothing
         Dim nNumDPs As Integer
-        Call oTestOT.GetFocusListData(ZenveLor.enuPeriodicity.Daily, 1, oDPs, nNumDPs)
+        Call oTestOT.GetFocusListData(ZenveLor.enuPeriodicity.enuPeriodDaily, 1, oDPs, nNumDPs)
         ' Callers get Nothing when the focus list returns no array. TestPatternSpeed reads
         ' oDPs.Length, so it relies on an array coming back.
         If oDPs Is Nothing Then Return Nothing

@@ -578,7 +578,7 @@ Friend Class frmPatterns
         tdbPatterns.Splits(0).DisplayColumns("Index").Visible = False
         tdbPatterns.Splits(0).DisplayColumns("CPRM3").Visible = False
 
-        VelnoMex.CGrid.LoadGrid(oIni, tdbPatterns, 50, 200, 50, 50, 0, 0, 0)
+        VelnoMex.CGrid.LoadGrid(oIni, tdbPatterns, New Integer() {50, 200, 50, 50, 0, 0, 0})
 
         ' FetchRowStyles is turned on when neither AuthorizedPatterns nor AuthorizedCPRM3 is set.
         If Not (modMain.goSecurity.AuthorizedPatterns Or modMain.goSecurity.AuthorizedCPRM3) Then

@@ -1,16 +1,16 @@
 #Region " Imports "
 
 Imports System.Data.SqlClient
-Imports VT_DataStoreAPI110.VT.DataStore
-Imports VT_Patterns110.VT.Patterns
-Imports VT_PatternsThree110.VT.Patterns.Three
-Imports VT_PatternsFour110.VT.Patterns.Four
-Imports VT_Utility110.VT.Utilities
+Imports VTDataStoreAPI110
+Imports CyvoVio
+Imports VTPatternsThree110
+Imports VTPatternsFour110
+Imports VelnoMex
 Imports C1.Win.C1TrueDBGrid
 Imports System.ComponentModel
 Imports System.Math
-Imports VT_ReportingEngine110.VT.Reporting
-Imports VT_Stops110.VT.Stops
+Imports VTReportingEngine110
+Imports VTStops110
 
 #End Region  'Imports
 

@@ -443,11 +443,11 @@ Partial Friend Class frmPatternsCPRM3
 
         'set the pivots setting
         Select Case nPivotTerm
-            Case ZenveLor.enuTerm.enuTermST
+            Case ZenveLor.enuTerm.enuTermShort
                 Me.chkPivotsST.Checked = True
-            Case ZenveLor.enuTerm.enuTermMT
+            Case ZenveLor.enuTerm.enuTermMedium
                 Me.chkPivotsMT.Checked = True
-            Case ZenveLor.enuTerm.enuTermLT
+            Case ZenveLor.enuTerm.enuTermLong
                 Me.chkPivotsLT.Checked = True
             ' Any term other than ST, MT or LT clears all three pivot boxes. GetDisplaySettings
             ' maps that state back to enuTermNotSet.
@@ -522,13 +522,13 @@ Partial Friend Class frmPatternsCPRM3
         ' in ST, MT, LT order wins.
         Select Case True
             Case Me.chkPivotsST.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuTermST
+                nPivotTerm = ZenveLor.enuTerm.enuTermShort
             Case Me.chkPivotsMT.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuTermMT
+                nPivotTerm = ZenveLor.enuTerm.enuTermMedium
             Case Me.chkPivotsLT.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuTermLT
+                nPivotTerm = ZenveLor.enuTerm.enuTermLong
             Case Else
-                nPivotTerm = ZenveLor.enuTerm.enuTermNotSet
+                nPivotTerm = ZenveLor.enuTerm.enuTermNone
         End Select
 
         'determine the assistant setting

@@ -47,7 +47,7 @@ Partial Friend Class frmPatternsCPRM3
                         If tResult.bCustom OrElse IsPatternEnabled(tResult.sPatternName, tResult.sDescription, tResult.nTerm) Then 'Only gather stats if this patterns are enabled 
                             ' Only formed patterns are counted; any other pattern type leaves the
                             ' statistics unchanged.
-                            If tResult.nType = CPatternBase.enuPatternType.enuPatternTypeFormed Then 'Only completed patterns
+                            If tResult.nType = CPatternBase.enuPatternType.enuPatternFormed Then 'Only completed patterns
                                 nMaxTerms = 3
 
                                 ' Keyed by sDescription, which DisplayPatternStatistics looks up
@@ -317,7 +317,7 @@ Partial Friend Class frmPatternsCPRM3
 	''' </summary>
 	Private Sub InitPatternsGrid(ByVal oIni As CIni)
 		CGrid.InitGrid(Me.tdbPatterns)
-        moGridPatterns = New VelnoMex.CGrid(Me.tdbPatterns, VelnoMex.CGrid.enuMultiSelect.AllCellsMultiSelect, False)
+        moGridPatterns = New VelnoMex.CGrid(Me.tdbPatterns, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectExtended, False)
 		' Locked columns cannot be edited in the grid. The hidden ProgID and Index columns carry
 		' the position in matPatterns.
 		Me.tdbPatterns.Splits(0).DisplayColumns("Pattern").Locked = True
@@ -329,7 +329,7 @@ Partial Friend Class frmPatternsCPRM3
 		CGrid.LoadGrid(oIni, Me.tdbPatterns, New Integer() {50, 120, 50, 50, 1, 1})
 
         CGrid.InitGrid(Me.tdbCustomPatterns)
-        moGridCustomPatterns = New VelnoMex.CGrid(Me.tdbCustomPatterns, VelnoMex.CGrid.enuMultiSelect.AllCellsMultiSelect, False)
+        moGridCustomPatterns = New VelnoMex.CGrid(Me.tdbCustomPatterns, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectExtended, False)
         Me.tdbCustomPatterns.Splits(0).DisplayColumns("Pattern").Locked = True
         Me.tdbCustomPatterns.Splits(0).DisplayColumns("ProgID").Locked = True
         Me.tdbCustomPatterns.Splits(0).DisplayColumns("Index").Locked = True
@@ -342,7 +342,7 @@ Partial Friend Class frmPatternsCPRM3
 		CGrid.InitGrid(Me.tdbSubPatterns)
         ' The sub-pattern grid selects whole rows, while the two pattern grids select individual
         ' cells.
-        moGridSubPatterns = New VelnoMex.CGrid(Me.tdbSubPatterns, VelnoMex.CGrid.enuMultiSelect.RowMultiSelect, False)
+        moGridSubPatterns = New VelnoMex.CGrid(Me.tdbSubPatterns, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, False)
 		Me.tdbSubPatterns.Splits(0).DisplayColumns("Pattern").Locked = True
 		Me.tdbSubPatterns.Splits(0).DisplayColumns("ProgID").Locked = True
 		Me.tdbSubPatterns.Splits(0).DisplayColumns("Index").Locked = True

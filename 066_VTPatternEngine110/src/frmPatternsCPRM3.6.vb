@@ -279,7 +279,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             ' Opens the add menu just below the toolbar buttons, with a 2 pixel gap.
-            mnuAdd.Show(Me, New System.Drawing.Point(ToolBar1.Left, ToolBar1.Top + ToolBar1.ButtonSize.Height + 2))
+            If e.Button Is cmdAdd Then cmdAdd_Click(sender, e)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
@@ -379,7 +379,7 @@ Partial Friend Class frmPatternsCPRM3
             With matPatterns(matPatterns.Length - 1)
                 .bCustom = True
                 .bCPRM3 = True
-                .oPlotInfo = New VelnoMex.CPlotTemplate(ZenveLor.enuPlotType.PatternPerformance)
+                .oPlotInfo = New VelnoMex.CPlotTemplate(ZenveLor.enuPlotType.enuPlotTypePatterns)
                 .oPlotInfo.Plottable = oPattern
                 .oPlotInfo.ProgID = sPatternClass
             End With
@@ -389,7 +389,7 @@ Partial Friend Class frmPatternsCPRM3
             With matPatternsCopy(matPatternsCopy.Length - 1)
                 .bCustom = True
                 .bCPRM3 = True
-                .oPlotInfo = New VelnoMex.CPlotTemplate(ZenveLor.enuPlotType.PatternPerformance)
+                .oPlotInfo = New VelnoMex.CPlotTemplate(ZenveLor.enuPlotType.enuPlotTypePatterns)
                 .oPlotInfo.ProgID = sPatternClass
             End With
             ' The grid is rebuilt from matPatterns after the arrays are extended, so the new row

@@ -123,6 +123,14 @@ Partial Friend Class frmPatternsCPRM3
     Private mnLastCustomPattern As Integer
     Private moSignalWatch As IOTSignalWatch
 
+    ''' <summary>
+    ''' The change that sends the charts to be analysed again, beside a parameter row of
+    ''' ctlPlottableSettings1 (0 and up): the enabled custom patterns.
+    ''' </summary>
+    Private Enum ePatternChartType
+        enuCustomPatterns = -1
+    End Enum
+
 #End Region
 
 End Class

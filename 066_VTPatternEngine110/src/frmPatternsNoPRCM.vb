@@ -154,12 +154,12 @@ Friend Class frmPatternsNoPRCM
 
         'Pivot Points
         Select Case nPivotTerm
-            Case ZenveLor.enuTerm.enuShortTerm
+            Case ZenveLor.enuTerm.enuTermShort
                 ' Checking one pivot button clears the other two through its handler.
                 chkPivotsST.Checked = True
-            Case ZenveLor.enuTerm.enuMediumTerm
+            Case ZenveLor.enuTerm.enuTermMedium
                 chkPivotsMT.Checked = True
-            Case ZenveLor.enuTerm.enuLongTerm
+            Case ZenveLor.enuTerm.enuTermLong
                 chkPivotsLT.Checked = True
             ' Any other term value shows no pivot selected. GetDisplaySettings returns that case
             ' as -1.
@@ -207,11 +207,11 @@ Friend Class frmPatternsNoPRCM
         'Pivots
         Select Case True
             Case chkPivotsST.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuShortTerm
+                nPivotTerm = ZenveLor.enuTerm.enuTermShort
             Case chkPivotsMT.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuMediumTerm
+                nPivotTerm = ZenveLor.enuTerm.enuTermMedium
             Case chkPivotsLT.Checked
-                nPivotTerm = ZenveLor.enuTerm.enuLongTerm
+                nPivotTerm = ZenveLor.enuTerm.enuTermLong
             Case Else
                 nPivotTerm = -1
         End Select

@@ -332,12 +332,12 @@ Friend Class frmResults
                                         bEnabled = oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermSML
                                         If bEnabled = False Then
                                             Select Case atPatStaRes(iCount).mnTerm
-                                                Case ZenveLor.enuTerm.enuTerm1
+                                                Case ZenveLor.enuTerm.enuTermShort
                                                     bEnabled = Not (oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermMedium OrElse oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermLong OrElse oSubPatternSetting.PatternTerm = (CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong))
 
-                                                Case ZenveLor.enuTerm.enuTerm2
+                                                Case ZenveLor.enuTerm.enuTermMedium
                                                     bEnabled = Not (oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermShort OrElse oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermLong OrElse oSubPatternSetting.PatternTerm = (CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong))
-                                                Case ZenveLor.enuTerm.enuTerm3
+                                                Case ZenveLor.enuTerm.enuTermLong
                                                     bEnabled = Not (oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermShort OrElse oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermMedium OrElse oSubPatternSetting.PatternTerm = (CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or CPatternPlotManager.enuPatternTerm.enuPatternTermMedium))
                                             End Select
                                         End If
@@ -410,7 +410,7 @@ SkipThisPattern:
         VelnoMex.CGrid.LoadGrid(oIni, Me.tdbStatistics, New Integer() {50, 150, 50, 50, 50, 50, 50, 50, 10})
 
         ' This wrapper raises the SelectionChanged event handled below.
-        Me.moGridStatistics = New VelnoMex.CGrid(Me.tdbStatistics, VelnoMex.CGrid.enuMultiSelect.Simple, True)
+        Me.moGridStatistics = New VelnoMex.CGrid(Me.tdbStatistics, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 
     End Sub
 

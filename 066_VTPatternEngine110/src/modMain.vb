@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ZenveLor
 Imports VTPatternEngine110.CPatternManager
-Imports VTPatternEngine110.CSecurity
+Imports VTIndi110.CSecurity
 Imports System.Collections.Generic
 
 Public Module modMain

@@ -6,6 +6,10 @@
 Public Class CMeasureAvgVolumePrice
     Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Average Volume*Price", "AvgVolumePrice", "The mean of volume times close over the 15 bars before the bar.")
+    End Sub
+
 #Region "Member Variables and Constants"
     ''' <summary>
     ''' Window length; Transform also divides by this, which holds because it only runs once a full

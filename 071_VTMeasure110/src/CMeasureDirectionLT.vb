@@ -6,6 +6,10 @@
 Public Class CMeasureDirectionLT
     Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend Change (L)", "TrendChangeL", "The MACD histogram (30, 55, 12) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
 #Region "Member Variables and Constants"
     Const SLOW As Integer = 55
     Const FAST As Integer = 30

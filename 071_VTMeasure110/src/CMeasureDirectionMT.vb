@@ -10,6 +10,10 @@ Imports ZenveLor
 Public Class CMeasureDirectionMT
    Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend Change (M)", "TrendChangeM", "The MACD histogram (12, 26, 9) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
 #Region "VTrader"
     ''' <summary>
     ''' The periods 26, 12 and 9 are passed unchanged to the shared routines on every call.

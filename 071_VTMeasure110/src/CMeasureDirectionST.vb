@@ -9,6 +9,10 @@ Imports ZenveLor
 Public Class CMeasureDirectionST
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend Change (S)", "TrendChangeS", "The MACD histogram (8, 15, 9) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
 #Region "VTrader"
     ''' <summary>
     ''' These periods (15, 8, 9) are the only difference from the medium-term class, which passes

@@ -16,6 +16,12 @@ Imports System.Runtime.InteropServices
 Public Class CMeasureMoneyFlow
     Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Money Flow", "MoneyFlow", "The mean of close times volume over the periods before the bar.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {15})
+        Parameter(0) = 15
+    End Sub
+
     Public Overrides ReadOnly Property _
       PositiveThreshold() As Single
         Get

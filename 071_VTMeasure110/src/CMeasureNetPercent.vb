@@ -17,6 +17,12 @@ Imports System.Runtime.InteropServices
 Public Class CMeasureNetPercent
     Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Net Percentage Change", "NetPercent", "The percent change of the close over the periods, scaled to the bar period.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {1})
+        Parameter(0) = 1
+    End Sub
+
     ''' <summary>
     ''' Lookback in bars, set through Parameter 0. The Single is rounded to Integer on assignment.
     ''' </summary>

@@ -13,6 +13,12 @@ Imports ZenveLor
 Public Class CMeasureNetPercentBar
 Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Net Percent (Bar)", "NetPercentBar", "The percent change of the close against the close the periods earlier, scaled to the bar period.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {1})
+        Parameter(0) = 1
+    End Sub
+
 	''' <summary>
 	''' Bars to look back, set through Parameter 0. CInt rounds to the nearest whole number with
 	''' ties to even, so 2.5 becomes 2.

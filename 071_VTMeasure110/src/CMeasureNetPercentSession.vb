@@ -13,6 +13,12 @@ Imports ZenveLor
 Public Class CMeasureNetPercentSession
 Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Net Percent (Session)", "NetPercentSession", "The percent change of the close against the daily close the periods before the bar's day.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {1})
+        Parameter(0) = 1
+    End Sub
+
 	''' <summary>
 	''' Daily records to look back, set through Parameter 0 and rounded by CInt. With 0, the bar is
 	''' compared with the close of the daily record found for its own date.

@@ -12,6 +12,12 @@ Imports VelnoMex
 <ComClass("7CDB8B60-13A9-466E-B568-F5DC09C4F96D", "B37774F5-1334-4E50-B3B2-B45578C5ED23")> _
 Public Class CMeasureRMLT
     Inherits CMeasurementBase
+
+    Public Sub New()
+        InitializeDescription("Relative Momentum (L)", "RelMomentumL", "The percent change over the periods less the market index's change over the same bars.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {20})
+        Parameter(0) = 20
+    End Sub
     
     Private Bars_Back As Integer
     Private Periods As Integer

@@ -9,6 +9,12 @@ Imports VelnoMex
 ''' </summary>
 <ComClass(CMeasureRMMT.ClassId, CMeasureRMMT.InterfaceId)> Public Class CMeasureRMMT
 	Inherits CMeasurementBase
+
+    Public Sub New()
+        InitializeDescription("Relative Momentum (M)", "RelMomentumM", "The percent change over the periods less the market index's change over the same bars.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {10})
+        Parameter(0) = 10
+    End Sub
 #Region "COM GUIDs"
 	' These  GUIDs provide the COM identity for this class 
 	' and its COM interfaces. If you change them, existing 

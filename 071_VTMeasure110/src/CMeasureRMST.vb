@@ -9,6 +9,12 @@ Imports VelnoMex
 ''' </summary>
 <ComClass(CMeasureRMST.ClassId, CMeasureRMST.InterfaceId)> Public Class CMeasureRMST
 	Inherits CMeasurementBase
+
+    Public Sub New()
+        InitializeDescription("Relative Momentum (S)", "RelMomentumS", "The percent change over the periods less the market index's change over the same bars.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {5})
+        Parameter(0) = 5
+    End Sub
 #Region "COM GUIDs"
 	' These  GUIDs provide the COM identity for this class 
 	' and its COM interfaces. If you change them, existing 

@@ -5,6 +5,12 @@ Imports System.Runtime.InteropServices
 Public Class CMeasureRelativeMomentum
     Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Relative Momentum", "RelMomentum", "The 5, 10 and 20 bar percent changes less the market index's, blended and scaled to the bar period.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {20})
+        Parameter(0) = 20
+    End Sub
+
     'IMPORTANT for matching up to old versions:
     'Bars Back - the number of bars back from the LAST bar where the Relative Value is the starting
     '   value for TimeRank indicators for intraday.  This value must be the same here as in the 1B measure- EOD will 0.

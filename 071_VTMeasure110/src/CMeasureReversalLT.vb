@@ -20,6 +20,10 @@ Imports Microsoft.VisualBasic
 Public Class CMeasureReversalLT
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Reversal (L)", "ReversalL", "The MACD histogram (30, 55, 12) per 1000 of the close on a bar where it crossed zero within the last two bars.")
+    End Sub
+
     ''' <summary>
     ''' SLOW, FAST and DELAY are passed as the slow, fast and signal periods of the histogram. BARS
     ''' sizes only the window scaled in CalculateReversal. The two-bar crossing look-back is written

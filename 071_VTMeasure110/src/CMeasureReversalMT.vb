@@ -18,6 +18,10 @@ Imports System.Runtime.InteropServices
 Public Class CMeasureReversalMT
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Reversal (M)", "ReversalM", "The MACD histogram (12, 26, 9) per 1000 of the close on a bar where it crossed zero within the last two bars.")
+    End Sub
+
     ''' <summary>
     ''' The common 12/26/9 MACD periods, passed as slow, fast and signal.
     ''' </summary>

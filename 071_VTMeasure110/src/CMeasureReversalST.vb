@@ -11,6 +11,10 @@ Imports ZenveLor
 ''' </summary>
 <ComClass("1677CE48-CC7D-429F-8F40-1C6FF5C83DE4", "4051D790-D0DF-475B-B1F0-D05591ED0E3D")> Public Class CMeasureReversalST
     Inherits CMeasurementBase
+
+    Public Sub New()
+        InitializeDescription("Reversal (S)", "ReversalS", "The MACD histogram (8, 15, 9) per 1000 of the close on a bar where it crossed zero within the last two bars.")
+    End Sub
     
     Private Const SLOW As Integer = 15
     Private Const FAST As Integer = 8

@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 <ComClass(CMeasureTrend.ClassId, CMeasureTrend.InterfaceId)> Public Class CMeasureTrend
 	Inherits CMeasureNetPercent
+
+    Public Sub New()
+        InitializeDescription("Trend", "Trend", "The percent change of the close over the periods, scaled to the bar period.")
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {10})
+        Parameter(0) = 10
+    End Sub
 #Region "COM GUIDs"
 	' These  GUIDs provide the COM identity for this class 
 	' and its COM interfaces. If you change them, existing 

@@ -11,6 +11,10 @@ Imports VelnoMex
 <ComClass("E527F993-B48E-4715-9088-23603FF5B456", "B4A1EE50-1381-4F38-8CCD-C6CF6FE0B489")> Public Class CMeasureTrendLT
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend (L)", "TrendL", "The MACD (30, 55) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
     ''' <summary>
     ''' MACD lengths for the long-term trend. The shared routines take slow before fast but hand
     ''' them to indMACD as fast then slow, so keep the argument order when calling them.

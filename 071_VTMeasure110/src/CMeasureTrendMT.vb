@@ -11,6 +11,10 @@ Imports VelnoMex
 <ComClass("2C344F9D-91BB-4314-80B8-F18C7B17CF19", "2D340991-89E1-4661-8E8F-5C5147AE71D9")> Public Class CMeasureTrendMT
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend (M)", "TrendM", "The MACD (12, 26) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
     ''' <summary>
     ''' Medium-term MACD lengths of 26 and 12, against 55 and 30 in CMeasureTrendLT. All arithmetic
     ''' is done by the shared routines there.

@@ -12,6 +12,10 @@ Imports ZenveLor
 Public Class CMeasureTrendST
 	Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Trend (S)", "TrendS", "The MACD (8, 15) as a fraction of the close, scaled to the bar period.")
+    End Sub
+
 	''' <summary>
 	''' The slow and fast lengths are passed to the shared routines in CMeasureTrendLT. This class
 	''' supplies only these lengths and its own scale.

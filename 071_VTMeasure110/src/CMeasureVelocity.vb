@@ -14,6 +14,10 @@ Imports VelnoMex.CUtility
 Public Class CMeasureVelocity
 	Inherits ZenveLor.CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Velocity", "Velocity", "The percent change of the close over 3 bars, scaled to the bar period.")
+    End Sub
+
 	''' <summary>
 	''' Each velocity value compares a close with the close this many bars earlier.
 	''' </summary>

@@ -13,6 +13,10 @@ Imports VelnoMex
 Public Class CMeasureVolatilityBreak
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Volatility Breakout", "VolatilityBreak", "The close less the median EMA of the 15-bar channel midpoint, over the channel height.")
+    End Sub
+
     '-----------------------------
     'CONSTANTS:
     '-----------------------------

@@ -12,6 +12,10 @@ Imports ZenveLor
 Public Class CMeasureVolumeChange
     Inherits CMeasurementBase
 
+    Public Sub New()
+        InitializeDescription("Volume Change", "VolumeChange", "The average volume of the last 3 bars over the average of the 100 bars before them.")
+    End Sub
+
     '-----------------------------
     'CONSTANTS:
     '-----------------------------

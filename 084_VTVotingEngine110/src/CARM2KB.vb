@@ -16,7 +16,7 @@ Friend Class CARM2KB
 	Const MAXNUM_KINDS_KB As Integer = 284
 	Const INI_SECT_ARM2 As String = "ARM2"
 	Const INI_SECT_ARM2R3 As String = "ARM2REL3"
-	Public Const ARM2SYSTERM As ZenveLor.enuTerm = ZenveLor.enuTerm.enuTermIntermediate
+	Public Const ARM2SYSTERM As ZenveLor.enuTerm = ZenveLor.enuTerm.enuTermMedium
 	Public Const KBLookupDisabled As Integer = -999
 
 
@@ -324,7 +324,7 @@ Friend Class CARM2KB
 				Select Case EnuTerm
 					Case ZenveLor.enuTerm.enuTermShort
 						PertLimit = 3
-					Case ZenveLor.enuTerm.enuTermIntermediate
+					Case ZenveLor.enuTerm.enuTermMedium
 						PertLimit = 5
 					Case ZenveLor.enuTerm.enuTermLong
 						PertLimit = 8
@@ -450,7 +450,7 @@ Friend Class CARM2KB
 
 					Case "M"c
 
-						maoFactor(ndx - 1).enuTerm = ZenveLor.enuTerm.enuTermIntermediate
+						maoFactor(ndx - 1).enuTerm = ZenveLor.enuTerm.enuTermMedium
 						If Not SetupTermType(maoFactor(ndx - 1), sIniFile, sFactVal) Then Return
 
 					Case "L"c
@@ -826,7 +826,7 @@ Friend Class CARM2KB
 						Select Case nModelTerm
 							Case ZenveLor.enuTerm.enuTermShort
 								cTerm = "S"c
-							Case ZenveLor.enuTerm.enuTermIntermediate
+							Case ZenveLor.enuTerm.enuTermMedium
 								cTerm = "M"c
 							Case ZenveLor.enuTerm.enuTermLong
 								cTerm = "L"c
@@ -989,9 +989,9 @@ Friend Class CARM2KB
 	Private Function nRetVal(ByVal Signal As Char, ByVal enuTerm As ZenveLor.enuTerm) As Integer
 
 		If (Signal = "L"c And enuTerm = ZenveLor.enuTerm.enuTermLong) Then Return 0
-		If (Signal = "L"c And enuTerm = ZenveLor.enuTerm.enuTermIntermediate) Then Return 1
+		If (Signal = "L"c And enuTerm = ZenveLor.enuTerm.enuTermMedium) Then Return 1
 		If (Signal = "S"c And enuTerm = ZenveLor.enuTerm.enuTermLong) Then Return 2
-		If (Signal = "S"c And enuTerm = ZenveLor.enuTerm.enuTermIntermediate) Then Return 3
+		If (Signal = "S"c And enuTerm = ZenveLor.enuTerm.enuTermMedium) Then Return 3
 		Return -1
 
 	End Function

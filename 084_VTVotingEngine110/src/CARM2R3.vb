@@ -268,11 +268,11 @@ Friend Class CARM2R3
 
         Dim nTerm As Char
         Select Case (nModelTerm)
-            Case enuTerm.TermLong
+            Case enuTerm.enuTermLong
                 nTerm = "L"c
-            Case enuTerm.TermMed
+            Case enuTerm.enuTermMedium
                 nTerm = "M"c
-            Case enuTerm.TermShort
+            Case enuTerm.enuTermShort
                 nTerm = "S"c
             ' Any other term is reported as "M".
             Case Else

@@ -269,7 +269,7 @@ Imports VelnoMex.CStrategyBlockUtils
         End Try
     End Sub
 
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -698,20 +698,20 @@ Imports VelnoMex.CStrategyBlockUtils
 
     Friend Function GetSymbolKBAndCmdty(ByVal nSymbolType As enuSymbolType, ByRef tCannedSettings As TypeCannedSettings, ByRef oARM2KB As CARM2KB, ByVal nCommodity As Short) As Boolean
         Select Case nSymbolType
-            Case enuSymbolType.ANYSTOCK, enuSymbolType.STOCK, enuSymbolType.COE
+            Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeOptionableEquity
                 tCannedSettings = mtStocks
                 oARM2KB = moStocksKB
-            Case enuSymbolType.MUTUALFUND
+            Case enuSymbolType.enuSymbolTypeFund
                 tCannedSettings = mtFunds
                 oARM2KB = moFundsKB
-            Case enuSymbolType.FUTURE, enuSymbolType.CONTINUOUS, enuSymbolType.FOREX
+            Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeForex
                 ' nCommodity must be a valid index into matFutures. matFutures is empty until
                 ' settings are applied or edited, so an empty array throws here.
                 tCannedSettings = matFutures(CInt(nCommodity))
                 oARM2KB = moFuturesKB
             ' Index, cash, synthetic and user symbols are filtered with the stock knowledge
             ' base.
-            Case enuSymbolType.INDEX, enuSymbolType.CASH, enuSymbolType.SYNTHETIC, enuSymbolType.USEROBJ
+            Case enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuCashEq, enuSymbolType.enuSymbolTypeComposite, enuSymbolType.enuSymbolTypeGroup
                 tCannedSettings = mtStocks
                 oARM2KB = moStocksKB
             ' An unknown symbol type fails an assertion in debug builds. In release builds it
@@ -863,12 +863,12 @@ Imports VelnoMex.CStrategyBlockUtils
 
         ' Index 0 of each pivot calculation fills the P arrays, and index 1 fills the V
         ' arrays. Each calculation uses afParams of {1}.
-        anShortPPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.SHORT, afParams).ArrayIntegerData(0)
-        anMediumPPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.MEDIUM, afParams).ArrayIntegerData(0)
-        nLongPPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.LONG, afParams).ArrayIntegerData(0)
-        anShortVPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.SHORT, afParams).ArrayIntegerData(1)
-        anMediumVPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.MEDIUM, afParams).ArrayIntegerData(1)
-        nLongVPivot = objDP.GetDPCalculation(enuDPCalculationType.Pivot, enuTerm.LONG, afParams).ArrayIntegerData(1)
+        anShortPPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, afParams).ArrayIntegerData(0)
+        anMediumPPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermMedium, afParams).ArrayIntegerData(0)
+        nLongPPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermLong, afParams).ArrayIntegerData(0)
+        anShortVPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, afParams).ArrayIntegerData(1)
+        anMediumVPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermMedium, afParams).ArrayIntegerData(1)
+        nLongVPivot = objDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermLong, afParams).ArrayIntegerData(1)
 
         'Cycle through all the data
         For nBar = 0 To tTrack.nNumSignals - 1
@@ -919,9 +919,9 @@ Imports VelnoMex.CStrategyBlockUtils
             sbSysSigThresh = modSignals.SigSign(modSignals.GetSignal(nToday, anSysSig(nSys), mnTolerance, False))
             ' The letter passed to FetchRecord is "L" for a long signal, "S" for a short one,
             ' and a space when there is no signal.
-            If sbSysSigThresh = enuSigSign.positive Then
+            If sbSysSigThresh = enuSigSign.enuLong Then
                 cSysSig = "L"c
-            ElseIf sbSysSigThresh = enuSigSign.negative Then
+            ElseIf sbSysSigThresh = enuSigSign.enuShort Then
                 cSysSig = "S"c
             Else
                 cSysSig = " "c
@@ -933,9 +933,9 @@ Imports VelnoMex.CStrategyBlockUtils
                 ' system agrees with the vote. Days with no agreeing system skip this cost.
                 If pivol Is Nothing Then
                     pivol = New CARM2KB.ARM2_PivotPoint
-                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anShortPPivots, anShortVPivots, enuTerm.SHORT)
-                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anMediumPPivots, anMediumVPivots, enuTerm.MEDIUM)
-                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anLongPPivots, anLongVPivots, enuTerm.LONG)
+                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anShortPPivots, anShortVPivots, enuTerm.enuTermShort)
+                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anMediumPPivots, anMediumVPivots, enuTerm.enuTermMedium)
+                    pivol.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anLongPPivots, anLongVPivots, enuTerm.enuTermLong)
                 End If
 
                 afParam = atSysStats(nSys).resParm
@@ -954,7 +954,7 @@ Imports VelnoMex.CStrategyBlockUtils
                     Exit Sub
                 End If
 
-                kboutput = oARM2KB.FetchRecord(asSystem(nSys), afParam, cSysSig, enuTerm.MEDIUM, nCommodity, mtStocks.atKBLookup(mtStocks.nIndex), kbkey)
+                kboutput = oARM2KB.FetchRecord(asSystem(nSys), afParam, cSysSig, enuTerm.enuTermMedium, nCommodity, mtStocks.atKBLookup(mtStocks.nIndex), kbkey)
                 If kboutput IsNot Nothing Then
 
                     'For now, trust the model with the highest hit ratio. We should evaluate the qualty, necessity,

@@ -188,7 +188,7 @@ Implements IDisposable, ISerializable
     End Try
   End Sub
 
-  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection)
     Dim sNativeError As String = String.Empty
 
     Try
@@ -383,9 +383,9 @@ Implements IDisposable, ISerializable
 
     sPath = AppPath() & "\ARM2Networks\"
     Select Case nSymbolType
-    Case ZenveLor.enuSymbolType.INDEX, _
-         ZenveLor.enuSymbolType.EQUITY, _
-         ZenveLor.enuSymbolType.BOND
+    Case ZenveLor.enuSymbolType.enuSymbolTypeIndex, _
+         ZenveLor.enuSymbolType.enuSymbolTypeStock, _
+         ZenveLor.enuSymbolType.enuSymbolTypeComposite
       sPath = sPath & "Stocks\"
       ' The networks are shared by every instance, so they are reloaded only when the cached type
       ' differs. Slot 0 takes the _L file and slot 1 the _S file.
@@ -395,7 +395,7 @@ Implements IDisposable, ISerializable
       End If
       oARM2KB = moStocksKB
 
-    Case ZenveLor.enuSymbolType.MUTUAL_FUND
+    Case ZenveLor.enuSymbolType.enuSymbolTypeFund
       sPath = sPath & "Funds\"
       If (moLastNetwork.NetWorkType <> CARM2R3.enuNetworkType.enuNetworkTypeFunds) Then
         moLastNetwork.LoadNetwork(sPath & "funds_L.net", CARM2R3.enuNetworkType.enuNetworkTypeFunds, 0)
@@ -403,9 +403,9 @@ Implements IDisposable, ISerializable
       End If
       oARM2KB = moFundsKB
 
-    Case ZenveLor.enuSymbolType.FUTURES_INDEX, _
-      ZenveLor.enuSymbolType.FUTURES_ENERGY, _
-      ZenveLor.enuSymbolType.FUTURES_GRAIN
+    Case ZenveLor.enuSymbolType.enuSymbolTypeFuture, _
+      ZenveLor.enuSymbolType.enuSymbolTypeCommodity, _
+      ZenveLor.enuSymbolType.enuSymbolTypeCommodity
       sPath = sPath & "Futures\"
       ' If either commodity file is missing, both fall back to the generic pair. For example,
       ' commodity XYZ uses XYZ_L.net and XYZ_S.net, but if XYZ_S.net is absent it uses
@@ -418,10 +418,10 @@ Implements IDisposable, ISerializable
       oARM2KB = moFuturesKB
 
     ' These types have no networks of their own and use the stock networks and knowledge base.
-    Case ZenveLor.enuSymbolType.UNKNOWN, _
-         ZenveLor.enuSymbolType.FOREX, _
-         ZenveLor.enuSymbolType.ECONOMIC, _
-         ZenveLor.enuSymbolType.PORTFOLIO
+    Case ZenveLor.enuSymbolType.enuSymbolTypeInvalid, _
+         ZenveLor.enuSymbolType.enuSymbolTypeForex, _
+         ZenveLor.enuSymbolType.enuSymbolTypeForexBase, _
+         ZenveLor.enuSymbolType.enuSymbolTypeGroup
       sPath = sPath & "Stocks\"
       If (moLastNetwork.NetWorkType <> CARM2R3.enuNetworkType.enuNetworkTypeStocks) Then
         moLastNetwork.LoadNetwork(sPath & "stocks_L.net", CARM2R3.enuNetworkType.enuNetworkTypeStocks, 0)
@@ -594,12 +594,12 @@ Implements IDisposable, ISerializable
 
       ' Index 0 of each calculation fills the P arrays and index 1 fills the V arrays, for terms 1
       ' to 3.
-      anShortPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_1, afParam).ArrayIntegerData(0)            'get pivotpoints
-      anMediumPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_2, afParam).ArrayIntegerData(0)
-      anLongPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_3, afParam).ArrayIntegerData(0)
-    anShortVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_1, afParam).ArrayIntegerData(1)
-    anMediumVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_2, afParam).ArrayIntegerData(1)
-    anLongVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.DPCALC_PIVOTPOINT, ZenveLor.enuTerm.TERM_3, afParam).ArrayIntegerData(1)
+      anShortPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermShort, afParam).ArrayIntegerData(0)            'get pivotpoints
+      anMediumPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermMedium, afParam).ArrayIntegerData(0)
+      anLongPPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermLong, afParam).ArrayIntegerData(0)
+    anShortVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermShort, afParam).ArrayIntegerData(1)
+    anMediumVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermMedium, afParam).ArrayIntegerData(1)
+    anLongVPivots = oDP.GetDPCalculation(ZenveLor.enuDPCalculationType.enuDPCalculationTypePivotPoints, ZenveLor.enuTerm.enuTermLong, afParam).ArrayIntegerData(1)
 
     For lTrack = 0 To oTrack.nNumSignals - 1
       'day by day execution ------------------------------------
@@ -683,8 +683,8 @@ Implements IDisposable, ISerializable
     For lSys = 0 To nNumSystems - 1
       eSignalSign = VelnoMex.modSignals.SigSign(VelnoMex.modSignals.GetSignal(nToday, anSysSig(lSys), Me.mnTolerance, False))
       Select Case eSignalSign
-      Case VelnoMex.modSignals.enuSigSign.LONG : cSignal = "L"c
-      Case VelnoMex.modSignals.enuSigSign.SHORT : cSignal = "S"c
+      Case VelnoMex.modSignals.enuSigSign.enuLong : cSignal = "L"c
+      Case VelnoMex.modSignals.enuSigSign.enuShort : cSignal = "S"c
       Case Else : cSignal = " "c
       End Select
 
@@ -695,9 +695,9 @@ Implements IDisposable, ISerializable
         'Need to detect pivots only once when first signal is found and re-use it for all other lopping
         If oPivotPoints Is Nothing Then
           oPivotPoints = New CARM2KB.ARM2_PivotPoint
-          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anShortPPivots, anShortVPivots, ZenveLor.enuTerm.TERM_1)      'day pivots
-          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anMediumPPivots, anMediumVPivots, ZenveLor.enuTerm.TERM_2)      'week pivots
-          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anLongPPivots, anLongVPivots, ZenveLor.enuTerm.TERM_3)    'months pivots
+          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anShortPPivots, anShortVPivots, ZenveLor.enuTerm.enuTermShort)      'day pivots
+          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anMediumPPivots, anMediumVPivots, ZenveLor.enuTerm.enuTermMedium)      'week pivots
+          oPivotPoints.GetPivotPionts(nToday, nEnd, afClose, afHigh, afLow, anLongPPivots, anLongVPivots, ZenveLor.enuTerm.enuTermLong)    'months pivots
         End If
 
         pdOptParam = atSysStats(lSys).resParm
@@ -721,7 +721,7 @@ Implements IDisposable, ISerializable
 
         ' The prediction always uses the TERM_2 horizon. kboutput is ByRef, so it keeps the last
         ' predictor result for the probe.
-        kboutput = moLastNetwork.MICROPREDITOR(asSystem(lSys), cSignal, ZenveLor.enuTerm.TERM_2, arm2input)
+        kboutput = moLastNetwork.MICROPREDITOR(asSystem(lSys), cSignal, ZenveLor.enuTerm.enuTermMedium, arm2input)
 
         If kboutput Is Nothing Then
         Else

@@ -250,7 +250,7 @@ Imports System.Windows.Forms
                                                ByVal sResultsPath As String, _
                                                ByVal sStrategyPassWord As String, _
                                                ByVal oDB As dao.Database, _
-                                               ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+                                               ByVal oADOConn As OleDb.OleDbConnection)
       Dim sERROR_LOCATION As String = ""
       Dim sPath As String
       Dim nOptimizeBy As enuCalculationType
@@ -270,18 +270,18 @@ Imports System.Windows.Forms
 
          oIni = New CIni(sPath, msUniqueID, sStrategyPassWord, oDB)
 
-         nOptimizeBy = oIni.LoadData("General", "OptimizeBy", enuCalculationType.enuCalculationType_NPPWithPenalty)
+         nOptimizeBy = oIni.LoadData("General", "OptimizeBy", enuCalculationType.enuCalculationTypeNetProfit)
 
          ' Only these four measures are accepted. Any other stored value is overwritten with NPP
          ' with penalty before ApplySettings runs, so the corrected value is the one that gets
          ' used.
          Select Case nOptimizeBy
-            Case enuCalculationType.enuCalculationType_MaximumDrawDown_USD_, _
-                 enuCalculationType.enuCalculationType_TotalNPP, _
-                 enuCalculationType.enuCalculationType_NPPWithPenalty, _
-                 enuCalculationType.enuCalculationType_PercentProfit_USD_
+            Case enuCalculationType.enuCalculationTypeAPR, _
+                 enuCalculationType.enuCalculationTypeAvgPerTrade, _
+                 enuCalculationType.enuCalculationTypeNetProfit, _
+                 enuCalculationType.enuCalculationTypeHitRate
             Case Else
-               oIni.SaveData("General", "OptimizeBy", enuCalculationType.enuCalculationType_NPPWithPenalty)
+               oIni.SaveData("General", "OptimizeBy", enuCalculationType.enuCalculationTypeNetProfit)
          End Select
 
          Call ApplySettings(oIni)
@@ -439,13 +439,13 @@ Imports System.Windows.Forms
 
       Try
          'OVERRIDE
-         colList.Add("MinAdvisor", enuFieldType.StrategyLong)
-         colList.Add("CutoffType", enuFieldType.StrategyLong)
-         colList.Add("Performance", enuFieldType.StrategyLong)
-         colList.Add("OptimizeBy", enuFieldType.StrategyLong)
-         colList.Add("Term", enuFieldType.StrategyLong)
-         colList.Add("NumBars", enuFieldType.StrategyLong)
-         colList.Add("ReversingSignal", enuFieldType.StrategyBoolean)
+         colList.Add("MinAdvisor", enuFieldType.enuFieldTypeLong)
+         colList.Add("CutoffType", enuFieldType.enuFieldTypeLong)
+         colList.Add("Performance", enuFieldType.enuFieldTypeLong)
+         colList.Add("OptimizeBy", enuFieldType.enuFieldTypeLong)
+         colList.Add("Term", enuFieldType.enuFieldTypeLong)
+         colList.Add("NumBars", enuFieldType.enuFieldTypeLong)
+         colList.Add("ReversingSignal", enuFieldType.enuFieldTypeBoolean)
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
       End Try
@@ -687,7 +687,7 @@ Imports System.Windows.Forms
 
       mnCutoffType = oIni.LoadData("General", "CutoffType", CInt(IIf(bOptimizeAdvisor, enuCutoffType.enuOptimized, enuCutoffType.enuFixed)))
 
-      ctlOptimizationMetrics.LoadSettings(oIni, moStops, moStopNBar, moStopNPP, False, mbReversingSignals, True, mnOptimizeBy, enuCalculationType.enuCalculationType_NPPWithPenalty)
+      ctlOptimizationMetrics.LoadSettings(oIni, moStops, moStopNBar, moStopNPP, False, mbReversingSignals, True, mnOptimizeBy, enuCalculationType.enuCalculationTypeNetProfit)
 
       mdSettingsDate = oIni.LoadData("General", "SettingsDate", #1/1/1970#)
    End Sub
@@ -824,9 +824,9 @@ Imports System.Windows.Forms
 
                ' A score array is written, and the block marked dirty, only when the new rating
                ' differs from the stored one. This keeps unchanged ranges from being rewritten.
-               If nScore <> CShort(IIf(nSigSign = modSignals.enuSigSign.enuLongSig, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec))) Then
+               If nScore <> CShort(IIf(nSigSign = modSignals.enuSigSign.enuLong, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec))) Then
                   nLabel = 12
-                  If nSigSign = modSignals.enuSigSign.enuLongSig Then
+                  If nSigSign = modSignals.enuSigSign.enuLong Then
                      anScoreLong.SetValue(nScore, nRec)
                   Else
                      anScoreShort.SetValue(nScore, nRec)
@@ -840,7 +840,7 @@ Imports System.Windows.Forms
             '*****************************************
             '* Use the score at nRec.
             '*****************************************
-            nScore = CShort(IIf(nSigSign = modSignals.enuSigSign.enuLongSig, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec)))
+            nScore = CShort(IIf(nSigSign = modSignals.enuSigSign.enuLong, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec)))
          End If
 
          '*****************************************
@@ -904,8 +904,8 @@ Imports System.Windows.Forms
          '*****************************************
          For nRec = nStartRec To nStartRec + nNumRec - 1
             nSigSign = modSignals.SigSign(CInt(anSig.GetValue(nRec)))
-            If nSigSign <> modSignals.enuSigSign.enuSidelineSig _
-               AndAlso CShort(IIf(nSigSign = modSignals.enuSigSign.enuLongSig, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec))) _
+            If nSigSign <> modSignals.enuSigSign.enuNone _
+               AndAlso CShort(IIf(nSigSign = modSignals.enuSigSign.enuLong, anScoreLong.GetValue(nRec), anScoreShort.GetValue(nRec))) _
                           < tStats.nAdvCutoff Then
                nLabel = 18
                anSig.SetValue(CShort(0), nRec)
@@ -1178,13 +1178,13 @@ ErrorHandler:
 
          Select Case nSymbolType
 
-            Case enuSymbolType.enuSymTypeForex, _
-                 enuSymbolType.enuSymTypeCommodity, _
-                 enuSymbolType.enuSymTypeIndex, _
-                 enuSymbolType.enuSymTypeCorrelationIndex, _
-                 enuSymbolType.enuSymTypeSpread, _
-                 enuSymbolType.enuSymTypeUser1, _
-                 enuSymbolType.enuSymTypeTradersNoteCurrency
+            Case enuSymbolType.enuSymbolTypeForex, _
+                 enuSymbolType.enuSymbolTypeCommodity, _
+                 enuSymbolType.enuSymbolTypeIndex, _
+                 enuSymbolType.enuSymbolTypeComposite, _
+                 enuSymbolType.enuSymbolTypeStockSpread, _
+                 enuSymbolType.enuSymbolTypeGroup, _
+                 enuSymbolType.enuCurrency
 
                '*****************************************
                '* If adjusted gain is:
@@ -1209,7 +1209,7 @@ ErrorHandler:
 
             ' Stocks need twice the adjusted APR for the same rating. At 210, sqrt(0.8 * 210 + 1)
             ' = 13, which gives 1.0.
-            Case enuSymbolType.enuSymTypeStock, enuSymbolType.enuSymTypeFund, enuSymbolType.enuSymTypeCash, enuSymbolType.enuSymTypeTNCStock
+            Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuCashEq, enuSymbolType.enuSymbolTypeOptionableEquity
 
                '*****************************************
                '* If adjusted gain is:
@@ -1269,7 +1269,7 @@ ErrorHandler:
          '*****************************************
          '* Calculate the new signal.
          '****************************************
-         If nSig <> modSignals.enuSigSign.enuSidelineSig Then
+         If nSig <> modSignals.enuSigSign.enuNone Then
             If nSig = nSigSign Then
                nPosRatings = nPosRatings * atData(nIndex).fRating
                nNegRatings = nNegRatings * (1 - atData(nIndex).fRating)

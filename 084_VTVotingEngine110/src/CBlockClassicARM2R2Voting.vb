@@ -1,6 +1,6 @@
 Imports ZenveLor
 Imports VelnoMex.modSignals
-Imports System.Data.OleDb
+Imports OleDb
 
 
 ''' <summary>

@@ -6,7 +6,7 @@ Imports VTGraphs110.modGraph
 Imports VTReportingEngine110.modReportEngineAPI
 Imports VTVotingEngine110.modMain
 Imports VTDataStoreAPI110.modDataStoreAPI
-Imports System.Data.OleDb
+Imports OleDb
 
 ''' <summary>
 ''' Composite block that owns a voting block and an ARM2R3 block. Nearly every call is passed to

@@ -258,7 +258,7 @@ Public Class CBlockClassicConfirmation
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -567,7 +567,7 @@ Public Class CBlockClassicConfirmation
             ' A positive timeframe with AnalysisAndAlign builds per-bar aligned signals instead of
             ' running moSystems on one adjusted provider.
             If moSystems.Timeframe > 0 AndAlso _
-               HigherTimeframesMethod = enuHigherTimeframesMethod.AnalysisAndAlign Then
+               HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign Then
                 'Higher Timeframes Against:
                 'This means that we deliver the DP to the Block, but the signals might be aligned to a different DP
 
@@ -586,7 +586,7 @@ Public Class CBlockClassicConfirmation
 
             ' This is the exact complement of the condition at 520, so each call runs exactly one
             ' of the two branches.
-            If HigherTimeframesMethod <> enuHigherTimeframesMethod.AnalysisAndAlign OrElse _
+            If HigherTimeframesMethod <> enuHigherTimeframesMethod.enuAlign OrElse _
                 moSystems.Timeframe <= 0 Then
                 'NORMAL
                 'Adjust TimeFrame:
@@ -624,7 +624,7 @@ Public Class CBlockClassicConfirmation
                 ' see ConfirmBefore in this same call. Later Analyze calls also see it until
                 ' LoadSettings or EditSettingsEx copies the method from moSystems again.
                 If moSystems.Timeframe <= 0 Then
-                    moConfirmation.HigherTimeframesMethod = enuHigherTimeframesMethod.ConfirmBefore
+                    moConfirmation.HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign
                 End If
 
             End If
@@ -638,8 +638,8 @@ Public Class CBlockClassicConfirmation
                 ' for AnalysisAndAlign or ConfirmAlign, and a negative timeframe is flagged. Both
                 ' confirmation tolerances apply.
                 oSignals.ConvertTracks(nPeriodicity, nCompression, oMyDP, oDP, _
-                                       (HigherTimeframesMethod = enuHigherTimeframesMethod.AnalysisAndAlign OrElse _
-                                        HigherTimeframesMethod = enuHigherTimeframesMethod.ConfirmAlign), _
+                                       (HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign OrElse _
+                                        HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign), _
                                        moSystems.Timeframe < 0, moConfirmation.ToleranceBefore, moConfirmation.ToleranceAfter)
             End If
 
@@ -667,7 +667,7 @@ Public Class CBlockClassicConfirmation
             ' When the method is AnalysisAndAlign, 565 only overrides it for a timeframe at or
             ' below zero. So this clear runs only for a positive timeframe, after the confirmation
             ' child has used the aligned tracks.
-            If HigherTimeframesMethod = enuHigherTimeframesMethod.AnalysisAndAlign AndAlso _
+            If HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign AndAlso _
                     moSystems.Timeframe <> 0 Then
                 ' Restore Time Frame
                 ' NEW v1.2.35 Changed Set_Period to ClearTracks so as to keep consistency of received tracks
@@ -719,7 +719,7 @@ Public Class CBlockClassicConfirmation
 
         ' nNumSignals is reused here: it now counts voted signals instead of holding a list index.
         ' oSignals must be a CVotingSignals, or the casts here and below throw.
-        nNumSignals = CType(oSignals, CVoteLineBase).VotedSignals(nPeriodicity, nCompression, anVotes, anVoteRecNum, Nothing, Nothing)
+        nNumSignals = CType(oSignals, CVotingSignals).VotedSignals(nPeriodicity, nCompression, anVotes, anVoteRecNum, Nothing, Nothing)
         If nNumSignals = 0 Then
             Return False
         End If
@@ -827,7 +827,7 @@ Public Class CBlockClassicConfirmation
             Dim sNativeInfo As String = String.Empty
 
             Try
-                VBAScriptNotifyPriority = enumNotifyPriority.TradingSystemName_2
+                VBAScriptNotifyPriority = enumNotifyPriority.enuMedium
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try

@@ -188,7 +188,7 @@ Imports VelnoMex
 
   End Sub
 
-  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
 
     Dim oIni As CIni
     Dim sPath As String
@@ -344,10 +344,10 @@ Imports VelnoMex
 
     Try
       ' These names must match the keys read in SetParameters.
-      colList.Add("ToleranceBefore", enuFieldType.enuInteger)
-      colList.Add("ToleranceAfter", enuFieldType.enuInteger)
-      colList.Add("ConfirmMethod", enuFieldType.enuInteger)
-      colList.Add("ConfirmPct", enuFieldType.enuFloat)
+      colList.Add("ToleranceBefore", enuFieldType.enuFieldTypeLong)
+      colList.Add("ToleranceAfter", enuFieldType.enuFieldTypeLong)
+      colList.Add("ConfirmMethod", enuFieldType.enuFieldTypeLong)
+      colList.Add("ConfirmPct", enuFieldType.enuFieldTypeSingle)
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -564,7 +564,7 @@ Imports VelnoMex
     ' arrays are sized from it. If a branch is added below without being counted here, the index
     ' runs past the arrays.
     If oSignals.HasTracks = True Then
-      If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.Manual Then
+      If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
         nNumSigPeriods = nNumSigPeriods + 1
       Else
         nNumSigPeriods = nNumSigPeriods + oSignals.NumTracks(oPeriod.Periodicity, oPeriod.Compression)
@@ -600,7 +600,7 @@ Imports VelnoMex
     ' In Manual mode all aligned signals are voted into one line, so the tracks take a single slot
     ' with index -1.
     If oSignals.HasTracks = True Then
-      If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.Manual Then
+      If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
         anNumConfirmSig(nConfirmSignalsTotal) = GetSignalsToConfirmWith(oDP, oPeriod, -1, nStartRec, nNumRec, oSignals, tSettings, anPeriodicity(nConfirmSignalsTotal), anCompression(nConfirmSignalsTotal), anConfirmSig)
         If anNumConfirmSig(nConfirmSignalsTotal) > 0 Then
           anPeriodicity(nConfirmSignalsTotal) = oPeriod.Periodicity
@@ -640,7 +640,7 @@ Imports VelnoMex
 
     For n = 1 To oSignals.NumChildSignals - 1
       If oSignals.ChildSignals(n).HasVote = True Then
-        If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.Manual Then
+        If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
           anNumConfirmSig(nConfirmSignalsTotal) = GetSignalsToConfirmWith(oDP, oPeriod, -1, nStartRec, nNumRec, oSignals, tSettings, anPeriodicity(nConfirmSignalsTotal), anCompression(nConfirmSignalsTotal), anConfirmSig)
         Else
           anNumConfirmSig(nConfirmSignalsTotal) = GetSignalsToConfirmWith(oDP, oPeriod, -1, nStartRec, nNumRec, oSignals.ChildSignals(n), tSettings, anPeriodicity(nConfirmSignalsTotal), anCompression(nConfirmSignalsTotal), anConfirmSig)
@@ -670,7 +670,7 @@ Imports VelnoMex
         ' Unlike the other branches, a track slot is filled even when it returned no signals;
         ' ConfirmSignals skips it by its count.
         For i = 0 To nNumConfirm - 1
-          If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.Manual Then
+          If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
             anNumConfirmSig(nConfirmSignalsTotal) = GetSignalsToConfirmWith(oDP, oPeriod, i, nStartRec, nNumRec, oSignals, tSettings, anPeriodicity(nConfirmSignalsTotal), anCompression(nConfirmSignalsTotal), anConfirmSig)
           Else
             anNumConfirmSig(nConfirmSignalsTotal) = GetSignalsToConfirmWith(oDP, oPeriod, i, nStartRec, nNumRec, oSignals.ChildSignals(n), tSettings, anPeriodicity(nConfirmSignalsTotal), anCompression(nConfirmSignalsTotal), anConfirmSig)
@@ -712,7 +712,7 @@ Imports VelnoMex
 
     ' In Manual mode the aligned signals are wrapped in a temporary group and combined with
     ' moVote. It returns -1 when nothing is aligned or the vote produces no signals.
-    If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.Manual Then
+    If Me.mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
       nNumSigs = oSignals.GetAlignedSignals(aoSignals)
 
       If nNumSigs = 0 Then Return -1

@@ -551,7 +551,7 @@ Partial Public Class CBlockConsensus
                 If (mbRetrain Or mbCollect) And mcolInputs.Count > 1 Then
                     ' With no matrix object yet nothing can be checked, so training is offered.
                     If moLongMatrix Is Nothing Then
-                        Return enuAITrain.enuTrainable
+                        Return enuAITrain.enuAITrainFull
                     End If
                     If mbDataCollectionComplete And moLongMatrix.Global Then
                         Dim oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -581,13 +581,13 @@ Partial Public Class CBlockConsensus
                         ' be added.
                         If bRetrain And mbCollect = False Then
                             'has to retrain for sure
-                            Return enuAITrain.enuTrained
+                            Return enuAITrain.enuAITrainFull
                         End If
                     End If
                     'still may have to train
-                    Return enuAITrain.enuTrainable
+                    Return enuAITrain.enuAITrainFull
                 Else
-                    Return enuAITrain.enuNone
+                    Return enuAITrain.enuAITrainNone
                 End If
             Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -615,7 +615,7 @@ Partial Public Class CBlockConsensus
     ''' is oDB.Name and the caller's connection is wrapped. If either is Nothing, sStrategyPath is
     ''' used with a new connection opened with the password.
     ''' </summary>
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Const sPROCEDURE As String = "LoadSettings"
         Dim sNativeStack As String = String.Empty
 
@@ -677,7 +677,7 @@ Partial Public Class CBlockConsensus
             CreateAllTables(oConn, oIni)
             ' A schema mismatch raises an error here, and the rest of the load is skipped.
             ValidateTables(oConn)
-            UpdateMeasurements(oConn, msUniqueID, enuAIType.enuConsensus, False)
+            UpdateMeasurements(oConn, msUniqueID, modAITypes.enuAIType.enuFuzzyLogic, False)
             LoadInputs(oConn)
 
             'Clean-up scripts:
@@ -694,7 +694,7 @@ Partial Public Class CBlockConsensus
 
 
             ' Scripts deleted above are regenerated from the current inputs and VBA targets.
-            SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, sFileTo, sStrategyName, enuAIType.enuConsensus, True, True)
+            SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, sFileTo, sStrategyName, modAITypes.enuAIType.enuFuzzyLogic, True, True)
 
             ' The default date marks a block that was never saved. On first load the current time
             ' is stored, so later loads keep a stable settings date.
@@ -964,7 +964,7 @@ Partial Public Class CBlockConsensus
                                                     msSelectedSymbol, _
                                                     msVBATargetLong, msVBATargetshort, _
                                                     mbTargetCutoff, mbCollect)
-                UpdateAIDataTables(mcolInputs, enuAIType.enuConsensus, False, mdtNNInputs, mdtSystemParams)
+                UpdateAIDataTables(mcolInputs, modAITypes.enuAIType.enuFuzzyLogic, False, mdtNNInputs, mdtSystemParams)
 
                 ' Each check runs only while no change has been found: settings text, then the
                 ' inputs table, the parameters table and the joined dataset.
@@ -1004,7 +1004,7 @@ Partial Public Class CBlockConsensus
 
             ' Scripts are rewritten whether or not the dialog was confirmed, because they were
             ' deleted before it opened.
-            SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, msVBARootName & "Input", sStrategyName, enuAIType.enuConsensus, True, True)
+            SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, msVBARootName & "Input", sStrategyName, modAITypes.enuAIType.enuFuzzyLogic, True, True)
 
             oIniIN.Dispose()
             oIniIN = Nothing
@@ -1108,9 +1108,9 @@ Partial Public Class CBlockConsensus
         Try
             'Parameters,that can be modified by the Strategy Finder
 
-            colList.Add("Long Cutoff", enuFieldType.enuNumeric)
-            colList.Add("Short Cutoff", enuFieldType.enuNumeric)
-            colList.Add("Filter Type", enuFieldType.enuString)
+            colList.Add("Long Cutoff", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Short Cutoff", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Filter Type", enuFieldType.enuFieldTypeString)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
@@ -1214,7 +1214,7 @@ Partial Public Class CBlockConsensus
 
             Dim sFileTo As String = msVBARootName & "Input"
             ' Scripts are written under the base strategy name and without VBA targets.
-            SaveInputScripts(mdtNNInputs, Nothing, Nothing, msVBARootName, sFileTo, sBaseStrategy, enuAIType.enuConsensus, True, True)
+            SaveInputScripts(mdtNNInputs, Nothing, Nothing, msVBARootName, sFileTo, sBaseStrategy, modAITypes.enuAIType.enuFuzzyLogic, True, True)
 
             If bSaveSettings = True Then
                 oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -1292,7 +1292,7 @@ Partial Public Class CBlockConsensus
             Dim nIndex As Integer
             Dim tOptimizeSettings As TypeAnalyzeSettings
 
-            If oPlot.PlotType <> enuPlotType.CONDITIONAL _
+            If oPlot.PlotType <> enuPlotType.enuPlotTypeSystem _
                 Then Exit Sub
 
             ' Arrays cover records 0..nStartRec+nNumRec-1; entries before nStartRec stay 0.
@@ -1303,10 +1303,10 @@ Partial Public Class CBlockConsensus
 
             ' Both sides read TrainFor from the long matrix. Long-only hides the short line, and
             ' short-only hides the long line.
-            bLongSignals = (moLongMatrix.TrainFor <> CMatrix.enuTrainFor.enuTrainShortOnly)
-            bShortSignals = (moLongMatrix.TrainFor <> CMatrix.enuTrainFor.enuTrainLongOnly)
+            bLongSignals = (moLongMatrix.TrainFor <> CMatrix.enuTrainFor.enuShort)
+            bShortSignals = (moLongMatrix.TrainFor <> CMatrix.enuTrainFor.enuLong)
 
-            Call modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afSignals, abSignals, enuAIType.enuConsensus, False, mcolTimeframes, Nothing, Nothing)
+            Call modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afSignals, abSignals, modAITypes.enuAIType.enuFuzzyLogic, False, mcolTimeframes, Nothing, Nothing)
 
             If bLongSignals And Not (afSignals Is Nothing) Then
                 ' tOptimizeSettings is a default-valued local, not the caller's tSettings.
@@ -1329,7 +1329,7 @@ Partial Public Class CBlockConsensus
                     afBottomBuffer(nIndex) = fMin
                     afTopBuffer(nIndex) = fMax
                 Next nIndex
-                Call oPlot.PlotFullIndicator(nStartRec, nStartRec + nNumRec - 1, afPlotSignals, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Green), enuLineStyle.enuSolid, 1, afBottomBuffer, afTopBuffer)
+                Call oPlot.PlotFullIndicator(nStartRec, nStartRec + nNumRec - 1, afPlotSignals, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Green), enuLineStyle.enuLineStyleSolid, 1, afBottomBuffer, afTopBuffer)
             End If
 
             If bShortSignals And Not (afSignals Is Nothing) Then
@@ -1349,7 +1349,7 @@ Partial Public Class CBlockConsensus
                     afBottomBuffer(nIndex) = fMin
                     afTopBuffer(nIndex) = fMax
                 Next nIndex
-                Call oPlot.PlotFullIndicator(nStartRec, nStartRec + nNumRec - 1, afPlotSignals, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red), enuLineStyle.enuSolid, 1, afBottomBuffer, afTopBuffer)
+                Call oPlot.PlotFullIndicator(nStartRec, nStartRec + nNumRec - 1, afPlotSignals, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red), enuLineStyle.enuLineStyleSolid, 1, afBottomBuffer, afTopBuffer)
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1434,31 +1434,31 @@ Partial Public Class CBlockConsensus
             ' With collection and training both off, a data collection pass is turned into a plain
             ' scoring pass instead of being skipped.
             If mbCollect = False And mbRetrain = False _
-                    And tPass = enuNeuralNetworkPass.DataCollection Then
-                tPass = enuNeuralNetworkPass.NONE
+                    And tPass = enuNeuralNetworkPass.enuCollectData Then
+                tPass = enuNeuralNetworkPass.enuAnalyze
             End If
 
             ' And binds tighter than Or. So this exits when no inputs are configured, or when
             ' collection and training are both off and the pass is anything but a scoring pass.
-            If mcolInputs.Count < 1 Or (mbCollect = False And mbRetrain = False) And tPass <> enuNeuralNetworkPass.NONE _
+            If mcolInputs.Count < 1 Or (mbCollect = False And mbRetrain = False) And tPass <> enuNeuralNetworkPass.enuAnalyze _
                 Then Exit Sub
 
             Select Case tPass
-                Case enuNeuralNetworkPass.InitializeDataCollection
+                Case enuNeuralNetworkPass.enuCollectDataInitialize
                     Call InitializeDataCollection()
                     dStartOfCalc = Now
-                Case enuNeuralNetworkPass.TrainPerSymbol
+                Case enuNeuralNetworkPass.enuTrainPerSymbol
                     Call TrainPerSymbol(oSymbol)
-                Case enuNeuralNetworkPass.DataCollection
+                Case enuNeuralNetworkPass.enuCollectData
                     Call PerformDataCollection(oDP, lStartRec, lNumRec, tSettings, oSymbol, oResult, oSignals)
-                Case enuNeuralNetworkPass.DataCollectionComplete
+                Case enuNeuralNetworkPass.enuCollectDataFinalize
                     mbDataCollectionComplete = True
                     ' Seconds is only the seconds component (0..59), not the total elapsed time; a
                     ' 90 second collection logs 30.
                     Log(TL("Data collection complete: %1 sec.", (Now.Subtract(dStartOfCalc).Seconds)))
-                Case enuNeuralNetworkPass.Train
+                Case enuNeuralNetworkPass.enuTrain
                     Call Train()
-                Case enuNeuralNetworkPass.NONE
+                Case enuNeuralNetworkPass.enuAnalyze
                     'Initial Pass: move original signals into buffers for evaluation in voting rules
                     'Second Pass is performed in ClickTrack() of rules
 
@@ -1481,7 +1481,7 @@ Partial Public Class CBlockConsensus
                     ' When oSignals is given, bUseValues stays False, so scores are always
                     ' recomputed and never cached.
                     If Not bUseValues Then
-                        Call Score(oDP, lStartRec, lNumRec, tSettings, oSignals, nPeriodicity, oSymbol, enuSignals.Original_Signals, 0, 0, Nothing, anScoreLong, anScoreShort)
+                        Call Score(oDP, lStartRec, lNumRec, tSettings, oSignals, nPeriodicity, oSymbol, enuSignals.enuSignalsNone, 0, 0, Nothing, anScoreLong, anScoreShort)
 
                         ' Only results computed without signals are cached. Remove before Add
                         ' replaces an entry, because Dictionary.Add throws on an existing key.
@@ -1528,7 +1528,7 @@ Partial Public Class CBlockConsensus
             Dim sNativeStack As String = String.Empty
 
             Try
-                Return ZenveLor.enumNotifyPriority.enuNormal
+                Return ZenveLor.enumNotifyPriority.enuMedium
             Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
             End Try
@@ -1578,7 +1578,7 @@ Partial Public Class CBlockConsensus
     ''' </summary>
     Private Sub ApplySettings(ByVal oIni As CIni, ByVal bInitStops As Boolean)
         Call InitStops(oIni, msStrategyPath, moTradePlans, moStops, moStopNBar, moStopNPP, mbTradePlan, bInitStops)
-        Call InitInputs(mdtNNInputs, mdtSystemParams, enuAIType.enuConsensus, False, mcolInputs)
+        Call InitInputs(mdtNNInputs, mdtSystemParams, modAITypes.enuAIType.enuFuzzyLogic, False, mcolInputs)
 
         Dim fScoreCutoff As Single = oIni.LoadData("ScoreCutoff", "Value", 0.0#)
         mfLongCutOff = oIni.LoadData("LongCutoff", "Value", fScoreCutoff)

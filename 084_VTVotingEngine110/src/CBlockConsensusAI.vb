@@ -105,7 +105,7 @@ Partial Public Class CBlockConsensus
             sSymbol = oSymbol.Symbol
             ' OTC futures are keyed by their commodity, the same key LoadLocalMatrix and
             ' FormatData use.
-            If oSymbol.SymbolType = enuSymbolType.FuturesOTC Then sSymbol = oSymbol.GetString("Commodity")
+            If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
 
             oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
                                     "Jet OLEDB:Engine Type=5;" & _
@@ -283,22 +283,22 @@ Partial Public Class CBlockConsensus
 
         ' A target type not listed here leaves the entry at 0.
         Select Case mnTargetType
-            Case enuTargetType.enuPNL
+            Case enuTargetType.enuProfit
                 'Raw PNL (not %)
                 afTarget(nRec) = oOrder.fProfitPctGross
             Case enuTargetType.enuAPR
                 'Average Gain Percent:
                 afTarget(nRec) = oOrder.fAPR
-            Case enuTargetType.enuPower
+            Case enuTargetType.enuAPR
                 ' Binary target: 1 for a gross gain, 0 for a flat or losing trade.
                 afTarget(nRec) = IIf(oOrder.fProfitPctGross > 0, 1, 0)
-            Case enuTargetType.enuSNR
+            Case enuTargetType.enuSignalToNoise
                 afTarget(nRec) = SignalToNoiseRatio(bLong, nRec, nLastDataRec, oDP)
             Case enuTargetType.enuExcursion
                 afTarget(nRec) = Excursion(bLong, nRec, nLastDataRec, oOrder.fProfitPctGross, oDP)
             Case enuTargetType.enuWildersRisk
                 afTarget(nRec) = WildersRisk(bLong, nRec, nLastDataRec, oDP)
-            Case enuTargetType.enuVBATarget
+            Case enuTargetType.enuOmniLanguageFormula
                 afTarget(nRec) = VBATarget(bLong, nRec, nLastDataRec, oDP, msVBARootName)
         End Select
     End Sub
@@ -406,7 +406,7 @@ Partial Public Class CBlockConsensus
         For nInput = 1 To mcolInputs.Count
             ' anTypes is indexed 1..Count alongside the inputs; an input with no side is used for
             ' both sides.
-            If anTypes(nInput) = enuAISignalType.None Or CBool(IIf(bLong, anTypes(nInput) = enuAISignalType.Long, anTypes(nInput) = enuAISignalType.Short)) Then
+            If anTypes(nInput) = modAITypes.enuAISignalType.enuBoth Or CBool(IIf(bLong, anTypes(nInput) = modAITypes.enuAISignalType.enuLong, anTypes(nInput) = modAITypes.enuAISignalType.enuShort)) Then
                 afInputs(nIndex) = afData(nInput, nRec)
                 If Not (Single.IsNegativeInfinity(afInputs(nIndex)) OrElse Single.IsPositiveInfinity(afInputs(nIndex)) OrElse Single.IsNaN(afInputs(nIndex))) Then
                     abInputs(nIndex) = abData(nInput, nRec)
@@ -488,7 +488,7 @@ Partial Public Class CBlockConsensus
                 'Symbol (that means for each symbol, matrices are trained on local DBs):
                 If bEqual And Not moLongMatrix.Global Then
                     sSymbol = oSymbol.Symbol
-                    If oSymbol.SymbolType = enuSymbolType.FuturesOTC Then sSymbol = oSymbol.GetString("Commodity")
+                    If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
                     bEqual = bEqual And (sSymbol = matMatrix(nLocIndex).Symbol)
                 End If
                 'If matrix was found:
@@ -539,7 +539,7 @@ Partial Public Class CBlockConsensus
 
         ReDim asInfo(2, nStartRec + nNumRec)
         Dim sSymbol As String = oSymbol.Symbol
-        If oSymbol.SymbolType = enuSymbolType.FuturesOTC Then sSymbol = oSymbol.GetString("Commodity")
+        If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
         For nRec = nStartRec To nStartRec + nNumRec - 1
             If bAllRecs OrElse IsVotedRec(nRec, anVotedSig, anVotedRec, bLong) Then
                 ' The trade must end inside the loaded range. With records 0..499, a signal at 495
@@ -556,7 +556,7 @@ Partial Public Class CBlockConsensus
                         tInput = mcolInputs(nInputIN)
                         ' Inputs tagged for the opposite side are skipped and untyped inputs are
                         ' kept, the same rule CountInputs and PerformRescale use.
-                        If tInput.nSignal <> IIf(bLong, enuAISignalType.Short, enuAISignalType.Long) Then
+                        If tInput.nSignal <> IIf(bLong, modAITypes.enuAISignalType.enuShort, modAITypes.enuAISignalType.enuLong) Then
                             nInputOUT = nInputOUT + 1
                             afFormatData(nInputOUT, nTrades) = afData(nInputIN, nRec)
                             abFormatData(nInputOUT, nTrades) = abData(nInputIN, nRec)
@@ -729,8 +729,8 @@ Partial Public Class CBlockConsensus
             Call oSignals.GetOrders(nPeriodicity, oDP.Compression, aoOrders)
         End If
 
-        bRunLong = Not (moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuTrainShortOnly)
-        bRunShort = Not (moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuTrainLongOnly)
+        bRunLong = Not (moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuShort)
+        bRunShort = Not (moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuLong)
 
         ' Filtering with no voted records has nothing to filter.
         If Not bAllRecs And anVotedRec Is Nothing Then Exit Sub
@@ -746,7 +746,7 @@ Partial Public Class CBlockConsensus
 
         'Get data:
         Call UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afSignals, abSignals, _
-                        enuAIType.enuConsensus, False, mcolTimeframes, oProbeLong, oProbeShort)
+                        modAITypes.enuAIType.enuFuzzyLogic, False, mcolTimeframes, oProbeLong, oProbeShort)
 
         'Long:
         If bRunLong And Not afSignals Is Nothing Then
@@ -872,7 +872,7 @@ Partial Public Class CBlockConsensus
                 ' above.
                 If IsVotedRec(oProbe.Rec, anSignals, anSigRec, bLong) Then
                     oProbe.LongSig = bLong
-                    nSignalProbe = IIf(oProbe.LongSig, enuSignals.LongOpen, enuSignals.ShortOpen)
+                    nSignalProbe = IIf(oProbe.LongSig, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort)
                     If bRunLong AndAlso oProbe.LongSig Then
                         oProbe = oProbeLong
                         fPrediction = afFuzzyTargetLong(oProbe.Rec)
@@ -923,12 +923,12 @@ Partial Public Class CBlockConsensus
         Call oSignals.VotedSignals(oDP.Periodicity, oDP.Compression, anVotedSig, anVotedRec, anLongScore, anShortScore)
 
         'Get data:
-        bUploaded = UploadData(mcolInputs, oDP, nStart, nNum, msVBARootName & "Input", afSignals, abSignals, enuAIType.enuConsensus, False, mcolTimeframes, Nothing, Nothing)
+        bUploaded = UploadData(mcolInputs, oDP, nStart, nNum, msVBARootName & "Input", afSignals, abSignals, modAITypes.enuAIType.enuFuzzyLogic, False, mcolTimeframes, Nothing, Nothing)
         If bUploaded = False Then Exit Sub
 
         ' Both sides follow the long matrix's TrainFor setting.
         nTargetFor = moLongMatrix.TrainFor
-        If nTargetFor <> enuTrainFor.enuTrainShortOnly Then
+        If nTargetFor <> enuTrainFor.enuShort Then
             Call CalculateTarget(True, oDP, oSymbol, nStart, nNum, afTargetLong, nBarsInTradeLong, tSettings, oResult, anLongScore, anShortScore)
             If FormatData(True, oDP, oSymbol, nStart, nNum, anVotedSig, anVotedRec, _
                             afSignals, abSignals, _
@@ -938,7 +938,7 @@ Partial Public Class CBlockConsensus
             End If
         End If
 
-        If nTargetFor <> enuTrainFor.enuTrainLongOnly Then
+        If nTargetFor <> enuTrainFor.enuLong Then
             Call CalculateTarget(False, oDP, oSymbol, nStart, nNum, afTargetShort, nBarsInTradeShort, tSettings, oResult, anLongScore, anShortScore)
             If FormatData(False, oDP, oSymbol, nStart, nNum, anVotedSig, anVotedRec, _
                     afSignals, abSignals, _
@@ -1063,7 +1063,7 @@ Partial Public Class CBlockConsensus
         ' oSettings is a default-valued local, and the whole chart is scored from record 0.
         Call Score(oDP, 0, oDP.NumRec, oSettings, oSignals, oDP.Periodicity, oSymbol, nSignal, nScore, fPrediction, oProbe, anScoreLong, anScoreShort)
 
-        oProbe.LongSig = IIf(nSignal = enuSignals.LongOpen, True, False)
+        oProbe.LongSig = IIf(nSignal = enuSignals.enuSignalsLong, True, False)
         ' No probe results means no signal was produced at this record.
         If oProbe.AIResults.Count = 0 Then     'probably did not vote
             Exit Sub
@@ -1074,9 +1074,9 @@ Partial Public Class CBlockConsensus
             tInput = mcolInputs.Item(nInput + 1)
             ' An input belongs to the probed side unless it is tagged for the other side; nInputs
             ' keeps the results aligned with the matrix inputs.
-            If (oProbe.LongSig And Not (tInput.nSignal = enuAISignalType.Short)) Or (Not oProbe.LongSig And Not (tInput.nSignal = enuAISignalType.Long)) Then
+            If (oProbe.LongSig And Not (tInput.nSignal = modAITypes.enuAISignalType.enuShort)) Or (Not oProbe.LongSig And Not (tInput.nSignal = modAITypes.enuAISignalType.enuLong)) Then
                 'Input is valid:
-                If tInput.nType = enuAIMeasurementType.Condition Then
+                If tInput.nType = modAITypes.enuAIMeasurementType.enuBinary Then
                     oProbe.AIResults(nInputs).BoolOperator = True
                 Else
                     oProbe.AIResults(nInputs).BoolOperator = False
@@ -1090,7 +1090,7 @@ Partial Public Class CBlockConsensus
         'The signal time is always openTime even for filter signals
         'Because the target vote is always the start of a trade regardless
         'No need to worry about missing profit targets. The targets are restored from anVotedSig.
-        If nSignal = enuSignals.LongOpen Then
+        If nSignal = enuSignals.enuSignalsLong Then
             ' Actual values are computed only up to nRec, the only index read afterwards.
             Call CalculateActualScore(oDP, nRec, oSymbol, oSettings, oResult, True, anScoreLong, afActualValue, afActualScore)
 
@@ -1399,7 +1399,7 @@ Partial Public Class CBlockConsensus
             oMatrix.Epochs = oIni.LoadData("Convergence", "Epochs", 1000)
             oMatrix.ConvergenceStop = oIni.LoadData("Convergence", "ConvergenceStop", 100)
             oMatrix.DataMining = oIni.LoadData("Convergence", "DataMining", False)
-            oMatrix.TrainFor = oIni.LoadData("Settings", "TrainFor", enuTrainFor.enuTrainLongShort)
+            oMatrix.TrainFor = oIni.LoadData("Settings", "TrainFor", enuTrainFor.enuBoth)
             oMatrix.BackTest = oIni.LoadData("TrainPeriod", "BackTest", True)
             oMatrix.BarsPriorTo = oIni.LoadData("TrainPeriod", "NumBars", 1000)
             oMatrix.LastDate = oIni.LoadData("TrainPeriod", "LastDate", Today)
@@ -1620,13 +1620,13 @@ Partial Public Class CBlockConsensus
         If bLong Then
             ' The long side checks the long matrix's TrainFor, and the short side checks the short
             ' matrix's.
-            If moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuTrainShortOnly Then
+            If moLongMatrix.TrainFor = CMatrix.enuTrainFor.enuShort Then
                 nSamples = 0
                 Exit Function
             End If
             sTable = msUniqueID & "_Data-L"
         Else
-            If moShortMatrix.TrainFor = CMatrix.enuTrainFor.enuTrainLongOnly Then
+            If moShortMatrix.TrainFor = CMatrix.enuTrainFor.enuLong Then
                 nSamples = 0
                 Exit Function
             End If

@@ -379,7 +379,7 @@ Partial Public Class CBlockFilter
     ''' oADOConn are supplied, the caller's connection is wrapped and the path comes from
     ''' oDB.Name. Otherwise a Jet connection to sStrategyPath is built with sStrategyPassWord.
     ''' </summary>
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sFn As String = String.Empty
         Try
             Dim oConn As CADOConnection
@@ -747,16 +747,16 @@ Partial Public Class CBlockFilter
             For Each tParam In mcolFilters
 
                 colParameters = New SortedList
-                colParameters.Add("Enabled", enuFieldType.enuBool)
-                colParameters.Add("Optimize", enuFieldType.enuBool)
+                colParameters.Add("Enabled", enuFieldType.enuFieldTypeBoolean)
+                colParameters.Add("Optimize", enuFieldType.enuFieldTypeBoolean)
                 For nParam = 0 To tParam.nNumParameter - 1
 
                     colFilter = New SortedList
-                    colFilter.Add("Default", enuFieldType.enuSingle)
-                    colFilter.Add("Min", enuFieldType.enuSingle)
-                    colFilter.Add("Max", enuFieldType.enuSingle)
-                    colFilter.Add("Increment", enuFieldType.enuSingle)
-                    colFilter.Add("Optimized", enuFieldType.enuBool)
+                    colFilter.Add("Default", enuFieldType.enuFieldTypeSingle)
+                    colFilter.Add("Min", enuFieldType.enuFieldTypeSingle)
+                    colFilter.Add("Max", enuFieldType.enuFieldTypeSingle)
+                    colFilter.Add("Increment", enuFieldType.enuFieldTypeSingle)
+                    colFilter.Add("Optimized", enuFieldType.enuFieldTypeBoolean)
                     colParameters.Add(tParam.asParamNames(nParam), colFilter)
                 Next nParam
                 colList.Add(tParam.sName, colParameters)
@@ -959,7 +959,7 @@ Partial Public Class CBlockFilter
         Dim sFn As String = String.Empty
         Try
 
-            If oPlot.PlotType <> enuPlotType.enuIndicator Then Exit Sub
+            If oPlot.PlotType <> enuPlotType.enuPlotTypeFilter Then Exit Sub
 
             'Checks if the symbol matches the DP symbol
             If msSymbol.Length > 0 And oDP.Symbol <> msSymbol Then Exit Sub
@@ -1170,7 +1170,7 @@ Partial Public Class CBlockFilter
 
             oPeriod = New CPeriod(nPeriodicity, nCompression)
             'Added condition for running higher timeframe dynamic mode
-            If mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuDynamicConfirmation AndAlso mnTimeframe > 0 Then
+            If mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar AndAlso mnTimeframe > 0 Then
                 RunFiltersDynamic(oDP, oSymbol, lStartRec, lNumRec, bOptimize, tSettings, oResult, oSignals, oPeriod)
             Else
                 RunFilters(oDP, oSymbol, lStartRec, lNumRec, bOptimize, tSettings, oResult, oSignals, oPeriod, mnTimeframe, False)
@@ -1213,7 +1213,7 @@ Partial Public Class CBlockFilter
                         Next
                     End If
                 Next
-                If mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuPreCalculation Then
+                If mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign Then
                     fNoOptimization = (mnTimeframe <= 0)
                 Else
                     fNoOptimization = True
@@ -1243,7 +1243,7 @@ Partial Public Class CBlockFilter
             Dim sFn As String = String.Empty
             Try
 
-                Return ZenveLor.enumNotifyPriority.enuLowPriority
+                Return ZenveLor.enumNotifyPriority.enuLowest
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sFn)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFn, False)
             End Try
@@ -1266,7 +1266,7 @@ Partial Public Class CBlockFilter
             sFilterName = Nothing
 
             If nType = ZenveLor.enumVBAScriptType.enuFilter OrElse _
-                nType = ZenveLor.enumVBAScriptType.enuTradingRuleScript Then
+                nType = ZenveLor.enumVBAScriptType.enuTradePlans Then
                 If Not mcolFilters Is Nothing Then
                     If sProgID.IndexOf(".") <> -1 Then sFilterName = sProgID.Substring(sProgID.IndexOf("."c) + 1)
 
@@ -1309,7 +1309,7 @@ Partial Public Class CBlockFilter
             If Not mcolFilters Is Nothing Then
 
                 For nIndex = 0 To asProgID.Length - 1
-                    If CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuFilter OrElse CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuTradingRuleScript Then
+                    If CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuFilter OrElse CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuTradePlans Then
                         If CStr(asProgID.GetValue(nIndex)).IndexOf(".") <> -1 Then sFilterName = CStr(asProgID.GetValue(nIndex)).Substring(CStr(asProgID.GetValue(nIndex)).IndexOf(".") + 1)
                         For Each tFilterInfo In mcolFilters
                             If Not sFilterName Is Nothing AndAlso sFilterName.Length > 0 AndAlso tFilterInfo.bEnabled AndAlso _
@@ -1599,7 +1599,7 @@ Partial Public Class CBlockFilter
                     If Not sStrategy Is Nothing AndAlso Not sStrategy.Length = 0 Then
 
                         If Not sScript.Trim.StartsWith("'") Then
-                            oFilterInfo.sLongPath = SaveScript(sName, sScript, sFullScript, enumVBAScriptType.enuFilterScript, sStrategy, False, True)
+                            oFilterInfo.sLongPath = SaveScript(sName, sScript, sFullScript, enumVBAScriptType.enuFilter, sStrategy, False, True)
 
                             'Reload the VBA object into the member variable.
                             oFilterInfo.oLongVBAFunc = New CVBAFilter(oFilterInfo.sLongPath)
@@ -1613,7 +1613,7 @@ Partial Public Class CBlockFilter
                     'Save script in a file 
                     If Not sStrategy Is Nothing AndAlso Not sStrategy.Length = 0 _
                        AndAlso Not sScript.Trim.StartsWith("'") Then
-                        oFilterInfo.sShortPath = SaveScript(sName, sScript, sFullScript, enumVBAScriptType.enuFilterScript, sStrategy, False, False)
+                        oFilterInfo.sShortPath = SaveScript(sName, sScript, sFullScript, enumVBAScriptType.enuFilter, sStrategy, False, False)
 
                         'Reload the VBA object into the member variable.
                         oFilterInfo.oShortVBAFunc = New CVBAFilter(oFilterInfo.sShortPath)
@@ -1662,7 +1662,7 @@ Partial Public Class CBlockFilter
         msSymbol = oIni.LoadData("General", "Symbol", "")
         mnTimeframe = oIni.LoadData("General", "TimeFrame", 0)
         mnHigherTimeframesMethod = CType(oIni.LoadData("General", "HigherTimeframesMethod", 1), enuHigherTimeframesMethod)
-        ctlOptimizationMetrics.LoadSettings(oIni, moStops, moStopNBar, moStopNPP, True, mbReversingSignals, True, mnOptimizeBy, enuCalculationType.enuCalcMarketValue)
+        ctlOptimizationMetrics.LoadSettings(oIni, moStops, moStopNBar, moStopNPP, True, mbReversingSignals, True, mnOptimizeBy, enuCalculationType.enuCalculationTypeNetProfit)
         mdSettingsDate = oIni.LoadData("General", "SettingsDate", #1/1/1970#)
     End Sub
 #End Region
@@ -2038,7 +2038,7 @@ Partial Public Class CBlockFilter
 
                     'Update progress bar
                     If nTickProgress Mod 5 = 0 Or nTickProgress > nTickNext Then
-                        If tSettings.nPass <> enuNeuralNetworkPass.enuNoRuns Then
+                        If tSettings.nPass <> enuNeuralNetworkPass.enuAnalyze Then
                             goProcess.ProcessMajor = String.Format("{0}: Collecting Samples...", oDPFilter.Symbol)
                         Else : goProcess.ProcessMajor = String.Format("{0}: {1}: Optimizing {2} {3} ({4})%...", _
                                                     oDPFilter.Symbol, msStrategyDisplayName, msUniqueID, sBaseTF, nTickProgress)
@@ -2072,7 +2072,7 @@ Partial Public Class CBlockFilter
             If bConvertSignal Then
                 ' The fifth argument is True for every higher-timeframe method except
                 ' pre-calculation, the same rule ConvertFilterRecord uses.
-                oSignals.ConvertFilters(oPeriodVote.Periodicity, oPeriodVote.Compression, oDPFilter, oDPVote, mnHigherTimeframesMethod <> enuHigherTimeframesMethod.enuPreCalculation, False)
+                oSignals.ConvertFilters(oPeriodVote.Periodicity, oPeriodVote.Compression, oDPFilter, oDPVote, mnHigherTimeframesMethod <> enuHigherTimeframesMethod.enuAlign, False)
                 'Signals and DP must match for the higher timeframe signals to be plotted.
 
                 If bNeedOptimizeLong AndAlso oDPVote.Symbol <> oDPFilter.Symbol Then
@@ -2123,7 +2123,7 @@ Partial Public Class CBlockFilter
 
         Dim abConvertedLong() As Boolean
         Dim abConvertedShort() As Boolean
-        CVotingSignals.TypeFilter.Convert(CType(oDPFrom, COTDPBase), CType(oDPTo, COTDPBase), abLong.Length, abLong, abShort, abConvertedLong, abConvertedShort, mnHigherTimeframesMethod <> enuHigherTimeframesMethod.enuPreCalculation, False)
+        CVotingSignals.TypeFilter.Convert(CType(oDPFrom, COTDPBase), CType(oDPTo, COTDPBase), abLong.Length, abLong, abShort, abConvertedLong, abConvertedShort, mnHigherTimeframesMethod <> enuHigherTimeframesMethod.enuAlign, False)
         abShort = abConvertedShort
         abLong = abConvertedLong
     End Sub
@@ -2989,7 +2989,7 @@ ErrTrap:
                 sFullScript = AddParametersIntoScript(oParamsList, sScript)
                 'Save script in a file 
                 If Not sScript.Trim.StartsWith("'") Then
-                    asPaths(nIndex) = SaveScript(sScriptName, sScript, sFullScript, enumVBAScriptType.enuFilterScript, sStrategy, True, bLong)
+                    asPaths(nIndex) = SaveScript(sScriptName, sScript, sFullScript, enumVBAScriptType.enuFilter, sStrategy, True, bLong)
                 End If
             End If
         Next
@@ -3044,7 +3044,7 @@ ErrTrap:
     ''' </summary>
     Friend Function Compile(ByVal sStrategy As String) As Boolean
         Dim sErrors As String
-        CIDE.GetInstance.Compile(enuVBACompileProject.enuStrategy, sStrategy, False, False, False, False, mdSettingsDate, sErrors)
+        CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, sStrategy, False, False, False, False, mdSettingsDate, sErrors)
         If sErrors Is Nothing OrElse sErrors.Length = 0 Then
             Return True
         Else
@@ -3058,7 +3058,7 @@ ErrTrap:
     ''' </summary>
     Private Function Compile() As Boolean
         Dim sErrors As String
-        CIDE.GetInstance.Compile(enuVBACompileProject.enuStrategy, "", False, False, False, False, mdSettingsDate, sErrors)
+        CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, "", False, False, False, False, mdSettingsDate, sErrors)
         If sErrors Is Nothing Then
             Return True
         Else
@@ -3088,7 +3088,7 @@ ErrTrap:
             End If
 
         Next
-        CIDE.GetInstance.Compile(enuVBACompileProject.enuStrategy, sStrategy, False, False, False, True, Date.MinValue, sErrors)
+        CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, sStrategy, False, False, False, True, Date.MinValue, sErrors)
 
         If sErrors Is Nothing OrElse sErrors.Length = 0 Then
             Return True
@@ -3132,7 +3132,7 @@ ErrTrap:
             Dim sFullScript As String = AddParametersIntoScript(atParams, sScript)
             'Save script in a file 
             If Not sScript.StartsWith("'") Then
-                SaveScript(sFileName, sScript, sFullScript, enumVBAScriptType.enuStrategyFilter, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath), True, bLong)
+                SaveScript(sFileName, sScript, sFullScript, enumVBAScriptType.enuFilter, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath), True, bLong)
             End If
         End If
 
@@ -3977,7 +3977,7 @@ ErrTrap:
                 'Parameters
                 For nCn = 0 To oIndi.NumParameters - 1
 
-                    If (oIndi.ParameterType(nCn) = enuParamType.enuEnum OrElse oIndi.ParameterType(nCn) = enuParamType.enuNumbers) = False Then
+                    If (oIndi.ParameterType(nCn) = enuParamType.enuParamTypeEnum OrElse oIndi.ParameterType(nCn) = enuParamType.enuParamTypeFloat) = False Then
                         dr = dtParams.NewRow
                         dr("Name") = CStr(gcolAllIndicators.GetKey(nIndex))
                         dr("Parameter") = nCn

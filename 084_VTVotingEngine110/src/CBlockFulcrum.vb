@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 Imports System.Runtime.Serialization
 Imports System.Security.Permissions
 Imports dao
-Imports System.Data.OleDb
+Imports OleDb
 Imports ZenveLor
 Imports VTReportingEngine110
 Imports VTVBA110
@@ -321,7 +321,7 @@ Partial Public Class CBlockFulcrum
 
   Private Sub ApplySettings(ByVal oIni As CIni)
     ' When no value is stored, trades are entered in all directions.
-    mnEntryType = oIni.LoadData("TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.entAllDirections)
+    mnEntryType = oIni.LoadData("TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.enuBoth)
     mdSettingsDate = oIni.LoadData("General", "SettingsDate", #1/1/1970#)
   End Sub
 
@@ -508,20 +508,20 @@ Partial Public Class CBlockFulcrum
     Dim sNativeStack As String = String.Empty
     Try
       ' These names must match the keys read in SetParameters.
-      colList.Add("ArmRule", ZenveLor.enuFieldType.ftList)
-      colList.Add("TradeRule", ZenveLor.enuFieldType.ftList)
-      colList.Add("Indefinite", ZenveLor.enuFieldType.ftBool)
-      colList.Add("ActiveFor", ZenveLor.enuFieldType.ftList)
-      colList.Add("ReactivateCount", ZenveLor.enuFieldType.ftList)
-      colList.Add("AdjustPosition", ZenveLor.enuFieldType.ftBool)
-      colList.Add("UseTradeCushion", ZenveLor.enuFieldType.ftBool)
-      colList.Add("TradeCushion", ZenveLor.enuFieldType.ftCurrency)
-      colList.Add("TradeCushionUnit", ZenveLor.enuFieldType.ftList)
-      colList.Add("UseFulcrumZone", ZenveLor.enuFieldType.ftBool)
-      colList.Add("FulcrumZone", ZenveLor.enuFieldType.ftCurrency)
-      colList.Add("FulcrumZoneUnit", ZenveLor.enuFieldType.ftList)
-      colList.Add("ATRPeriods", ZenveLor.enuFieldType.ftList)
-      colList.Add("ArmWhenInZone", ZenveLor.enuFieldType.ftBool)
+      colList.Add("ArmRule", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("TradeRule", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("Indefinite", ZenveLor.enuFieldType.enuFieldTypeBoolean)
+      colList.Add("ActiveFor", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("ReactivateCount", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("AdjustPosition", ZenveLor.enuFieldType.enuFieldTypeBoolean)
+      colList.Add("UseTradeCushion", ZenveLor.enuFieldType.enuFieldTypeBoolean)
+      colList.Add("TradeCushion", ZenveLor.enuFieldType.enuFieldTypeSingle)
+      colList.Add("TradeCushionUnit", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("UseFulcrumZone", ZenveLor.enuFieldType.enuFieldTypeBoolean)
+      colList.Add("FulcrumZone", ZenveLor.enuFieldType.enuFieldTypeSingle)
+      colList.Add("FulcrumZoneUnit", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("ATRPeriods", ZenveLor.enuFieldType.enuFieldTypeLong)
+      colList.Add("ArmWhenInZone", ZenveLor.enuFieldType.enuFieldTypeBoolean)
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
@@ -670,11 +670,11 @@ Partial Public Class CBlockFulcrum
       ' and analysis stops.
       oOTDP = DirectCast(oDP, ZenveLor.COTDPBase)
       ' Option data is loaded only once per provider, on the first option-target run.
-      If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.Option AndAlso oOTDP.OptionData Is Nothing Then
-        oOTDP.OptionData = VelnoMex.modUtilityMain.goGlobals.goOptionsDataManager.LoadOptionable(oOTDP.Symbol, oOTDP.Country, oOTDP.Exchange, ZenveLor.enuSymbolType.Option)
+      If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oOTDP.OptionData Is Nothing Then
+        oOTDP.OptionData = VelnoMex.modUtilityMain.goGlobals.goOptionsDataManager.LoadOptionable(oOTDP.Symbol, oOTDP.Country, oOTDP.Exchange, ZenveLor.enuSymbolType.enuSymbolTypeOption)
       End If
 
-      If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.Option AndAlso Not oDP.SupportsOptions Then
+      If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso Not oDP.SupportsOptions Then
         oSignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, oDP.NumRec, 0, Nothing, Nothing, Nothing, Nothing)
         Exit Sub
       End If
@@ -756,8 +756,8 @@ Partial Public Class CBlockFulcrum
 
             'negative fulcrums when going short only short side
             'negative fulcrums when entering both
-            bLongExecutionAllowed = bLongFulcrum AndAlso mnEntryType <> ITradePlan.enuEntryType.entShortsOnly AndAlso CBool(IIf(moFulcrum.RespectSignalDirection, nFulcrumSig <> 2, True))
-            bShortExecutionAllowed = bShortFulcrum AndAlso mnEntryType <> ITradePlan.enuEntryType.entLongsOnly AndAlso CBool(IIf(moFulcrum.RespectSignalDirection, nFulcrumSig <> 1, True))
+            bLongExecutionAllowed = bLongFulcrum AndAlso mnEntryType <> ITradePlan.enuEntryType.enuShorts AndAlso CBool(IIf(moFulcrum.RespectSignalDirection, nFulcrumSig <> 2, True))
+            bShortExecutionAllowed = bShortFulcrum AndAlso mnEntryType <> ITradePlan.enuEntryType.enuLongs AndAlso CBool(IIf(moFulcrum.RespectSignalDirection, nFulcrumSig <> 1, True))
 
             'RESET ARRAYS (ADD NEW ORDER STRATEGY OBJECT TO EACH ARRAY MEMBER)
             PrepareNextFulcrum(lIndex, lNumFulcrums, nFulcrumSig, lNumNewSignals, aoPlanOrders)
@@ -799,8 +799,8 @@ Partial Public Class CBlockFulcrum
                 'IF A LONG OR SHORT ORDER OR BOTH IS FOUND ************************************
                 'if nNewOrderAction = 0 then we have a stop loss - in this case we need to keep lIndex and lFulcrumAction,
                 'otherwise we reset both to lNumFulcrums + 1 in order to avoid a potential fulcrum start within this stop loss
-                If (nNewOrderAction = ZenveLor.IOrder.enuOrderAction.entLong) Or (nNewOrderAction = ZenveLor.IOrder.enuOrderAction.entShort) Then
-                  nFulcrumTradeDirection = CInt(IIf(nNewOrderAction = ZenveLor.IOrder.enuOrderAction.entLong, 1, 2))
+                If (nNewOrderAction = ZenveLor.IOrder.enuOrderAction.enuBuy) Or (nNewOrderAction = ZenveLor.IOrder.enuOrderAction.enuSellShort) Then
+                  nFulcrumTradeDirection = CInt(IIf(nNewOrderAction = ZenveLor.IOrder.enuOrderAction.enuBuy, 1, 2))
                   'get the entry/exit signal going forward
                   anNewVBAStopsCalculated(lJndex) = anNewVBAStopsCalculated(lJndex) Or nFulcrumTradeDirection
 
@@ -1030,7 +1030,7 @@ Partial Public Class CBlockFulcrum
     Get
       Dim sNativeStack As String = String.Empty
       Try
-        Return ZenveLor.enumNotifyPriority.EventModelCreation
+        Return ZenveLor.enumNotifyPriority.enuHighest2
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
       End Try
@@ -1040,7 +1040,7 @@ Partial Public Class CBlockFulcrum
   Public Overrides Sub VBAScriptDeleted(ByVal nType As ZenveLor.enumVBAScriptType, ByVal sProgID As String)
     Dim sNativeStack As String = String.Empty
     Try
-      If nType <> ZenveLor.enumVBAScriptType.Model Then Exit Sub
+      If nType <> ZenveLor.enumVBAScriptType.enuBoolFunc Then Exit Sub
       ' Until a strategy has been loaded there are no collections to refresh.
       If msStrategyPath Is Nothing Then Exit Sub
 
@@ -1060,7 +1060,7 @@ Partial Public Class CBlockFulcrum
 
       ' Any one Model script is enough. An empty array changes nothing.
       For lIndex = 0 To anType.Length - 1
-        If CInt(anType.GetValue(lIndex)) = ZenveLor.enumVBAScriptType.Model Then
+        If CInt(anType.GetValue(lIndex)) = ZenveLor.enumVBAScriptType.enuBoolFunc Then
           bModels = True
           Exit For
         End If
@@ -1094,10 +1094,10 @@ Partial Public Class CBlockFulcrum
     Try
       ' The trade-fulcrum project, which SaveScripts compiles, is among the excluded projects.
       ' Only the remaining projects refresh the VBA stops.
-      If nType = ZenveLor.enuVBACompileProject.eProjFilters Then Exit Sub
-      If nType = ZenveLor.enuVBACompileProject.eProjGroupScores Then Exit Sub
-      If nType = ZenveLor.enuVBACompileProject.eProjLineSignals Then Exit Sub
-      If nType = ZenveLor.enuVBACompileProject.eProjTradeFulcrums Then Exit Sub
+      If nType = ZenveLor.enuVBACompileProject.enuCompileLists Then Exit Sub
+      If nType = ZenveLor.enuVBACompileProject.enuCompileLists Then Exit Sub
+      If nType = ZenveLor.enuVBACompileProject.enuCompileLists Then Exit Sub
+      If nType = ZenveLor.enuVBACompileProject.enuCompileTradePlans Then Exit Sub
 
       If moTemplate IsNot Nothing Then
         moTradePlanBlock.PrepareVBAStops(moTemplate.LongPlan)
@@ -1152,7 +1152,7 @@ Partial Public Class CBlockFulcrum
     moFulcrum = moFulcrumMgr.InitializeFulcrum
     moFulcrum.AccountName = oIni.LoadData("Settings", "AccountName", "Default")
     moFulcrum.InitialQuantity = oIni.LoadData("Settings", "InitialQuantity", 100)
-    moFulcrum.TradeCondition = oIni.LoadData("Settings", "TradeCondition", IFulcrum.enuFulcrumTradeCondition.tcUseSetupPrice)
+    moFulcrum.TradeCondition = oIni.LoadData("Settings", "TradeCondition", IFulcrum.enuFulcrumTradeCondition.enuBoth)
     moFulcrum.TradePlan = oIni.LoadData("Settings", "TradePlan", "Default")
     moFulcrum.ArmedRule = oIni.LoadData("Settings", "ArmedRule", 0)
     moFulcrum.TradeRule = oIni.LoadData("Settings", "TradeRule", 0)
@@ -1241,17 +1241,17 @@ Partial Public Class CBlockFulcrum
     Dim fFulcrumExitPrice As Single
     Dim nStructureLong As ZenveLor.IOrder.enuOrderAction, nStructureShort As ZenveLor.IOrder.enuOrderAction
 
-    nStructureLong = ZenveLor.IOrder.enuOrderAction.None
-    nStructureShort = ZenveLor.IOrder.enuOrderAction.None
+    nStructureLong = ZenveLor.IOrder.enuOrderAction.enuNoAction
+    nStructureShort = ZenveLor.IOrder.enuOrderAction.enuNoAction
 
     ' setup the current state of the fulcrum as triggered
-    moFulcrum.State = IFulcrum.enuFulcrumState.Trigger
+    moFulcrum.State = IFulcrum.enuFulcrumState.enuFired
 
     ' This routine rewrites the shared moFulcrum. State, TradeCondition and the prices keep the
     ' values of the last armed side, and a later SaveINISettings stores the TradeCondition left
     ' here.
     If bArmedLong Then
-      moFulcrum.ArmedCondition = IFulcrum.enuFulcrumTradeCondition.tcEnterAtOrBeyond
+      moFulcrum.ArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuLong
       moFulcrum.TradeCondition = moFulcrum.ArmedCondition
       moFulcrum.Price1 = fLongPosition
       moFulcrum.Price2 = moFulcrum.Price1
@@ -1262,7 +1262,7 @@ Partial Public Class CBlockFulcrum
 
     'This object setup for short signals
     If bArmedShort Then
-      moFulcrum.ArmedCondition = IFulcrum.enuFulcrumTradeCondition.tcEnterAtOrBelow
+      moFulcrum.ArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuShort
       moFulcrum.TradeCondition = moFulcrum.ArmedCondition
       moFulcrum.Price1 = fShortPosition
       moFulcrum.Price2 = moFulcrum.Price1
@@ -1271,14 +1271,14 @@ Partial Public Class CBlockFulcrum
     End If
 
     'Assign the type of order to be created.
-    If nStructureLong = ZenveLor.IOrder.enuOrderAction.entLong And nStructureShort = ZenveLor.IOrder.enuOrderAction.entShort Then
+    If nStructureLong = ZenveLor.IOrder.enuOrderAction.enuBuy And nStructureShort = ZenveLor.IOrder.enuOrderAction.enuSellShort Then
       'LONG and SHORT for this index
       If oDP.Close(nCurrentRec) >= oDP.Open(nCurrentRec) Then
-        Return ZenveLor.IOrder.enuOrderAction.entLong
+        Return ZenveLor.IOrder.enuOrderAction.enuBuy
       Else
-        Return ZenveLor.IOrder.enuOrderAction.entShort
+        Return ZenveLor.IOrder.enuOrderAction.enuSellShort
       End If
-    ElseIf nStructureLong = ZenveLor.IOrder.enuOrderAction.entLong Then
+    ElseIf nStructureLong = ZenveLor.IOrder.enuOrderAction.enuBuy Then
       'LONG only
       Return nStructureLong
     Else
@@ -1315,16 +1315,16 @@ Partial Public Class CBlockFulcrum
     'Create General Code VBA:  Code is static, no changes by user allowed
     If msPositionLong.Trim.Length > 0 Then
       sName = sVBARootName & "PositionLong"
-      sScriptPath = CIDE.SaveScript(enumVBAScriptType.FunctionPositivity, sVBAStrategyRoot, sName, "Return " & msPositionLong, True)
+      sScriptPath = CIDE.SaveScript(enumVBAScriptType.enuBoolFunc, sVBAStrategyRoot, sName, "Return " & msPositionLong, True)
     End If
 
     If msPositionShort.Trim.Length > 0 Then
       sName = sVBARootName & "PositionShort"
-      sScriptPath = CIDE.SaveScript(enumVBAScriptType.FunctionPositivity, sVBAStrategyRoot, sName, "Return " & msPositionShort, True)
+      sScriptPath = CIDE.SaveScript(enumVBAScriptType.enuBoolFunc, sVBAStrategyRoot, sName, "Return " & msPositionShort, True)
     End If
 
     'This compiles ALL VBA sections:  General Code, Custom Formulas and Trade Plan functions
-    CIDE.GetInstance.Compile(enuVBACompileProject.eProjTradeFulcrums, sVBAStrategyRoot, False, False, False, False, Date.MinValue, sError)
+    CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileTradePlans, sVBAStrategyRoot, False, False, False, False, Date.MinValue, sError)
 
     If sError Is Nothing OrElse sError.Length = 0 Then
       Return True

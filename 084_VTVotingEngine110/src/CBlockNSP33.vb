@@ -80,7 +80,7 @@ Public Class CBlockNSP33
 
   End Function
 
-  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
 
     Dim sCaller As String = String.Empty
     Dim sFilePath As String

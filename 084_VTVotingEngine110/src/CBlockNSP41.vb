@@ -162,7 +162,7 @@ Imports dao
                 ReDim anScoreShort(nStartRec + nNumRec - 1)
                 ' VotedSignals reads the current vote line into lDirection1 and lDate1 and fills
                 ' the score arrays. It must run before the line is cleared below.
-                CType(oSignals, CVoteLineBase).VotedSignals(nPeriodicity, nCompression, lDirection1, lDate1, anScoreLong, anScoreShort)
+                CType(oSignals, CVotingSignals).VotedSignals(nPeriodicity, nCompression, lDirection1, lDate1, anScoreLong, anScoreShort)
 
                 ' Clears the vote line to zero signals, so only the signals added back below
                 ' remain.

@@ -542,7 +542,7 @@ Public MustInherit Class CBlockNSPBase
             ' the strategy has just put into oSignals2. It fills the four arrays and returns how
             ' many votes they hold. The cast requires the strategy's signals object to derive from
             ' CVoteLineBase, or an InvalidCastException is raised.
-            nNumOfVotes = DirectCast(oSignals2, CVoteLineBase).VotedSignals(nPeriodicity, nCompression, anSigDateLng, _
+            nNumOfVotes = DirectCast(oSignals2, CVotingSignals).VotedSignals(nPeriodicity, nCompression, anSigDateLng, _
                          anSigTime, anVote, anConfidence)
 
             ' The record count passed here is oDP.NumRec, the provider's full record count, not
@@ -591,7 +591,7 @@ Public MustInherit Class CBlockNSPBase
         Dim sError As String
 
         'Compile first
-        If CIDE.GetInstance().Compile(enuVBACompileProject.PriveRelProprietary, sBlockFileName, False, False, False, False, SettingsDate, sError) = False Then
+        If CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileStrategies, sBlockFileName, False, False, False, False, SettingsDate, sError) = False Then
             'There were compile errors VBA code
             'Log compile errors            
             modOTError.Log(modLocalize.TL("Compile errors in strategy: '%1'", sBlockFileName))

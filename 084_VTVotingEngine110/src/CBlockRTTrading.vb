@@ -289,7 +289,7 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
       LogError(Ex, Err.Number, Err.Description, Ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
     End Try
   End Sub
-  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+  Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection)
     Dim sSource As String = String.Empty
 
     Try
@@ -515,18 +515,18 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
     Dim sSource As String = String.Empty
 
     Try
-      colList.Add("Time Controls", enuFieldType.Boolean)
-      colList.Add("Start Hour", enuFieldType.Integer)
-      colList.Add("Start Minute", enuFieldType.Integer)
-      colList.Add("End Hour", enuFieldType.Integer)
-      colList.Add("End Minute", enuFieldType.Integer)
-      colList.Add("Signal Quality", enuFieldType.Boolean)
-      colList.Add("Signal Quality Value", enuFieldType.Single)
-      colList.Add("Trend Confirmation", enuFieldType.Boolean)
-      colList.Add("Trend Confirmation Value", enuFieldType.Single)
-      colList.Add("Higher Timeframe Trend Confirmation", enuFieldType.Boolean)
-      colList.Add("Timeframe", enuFieldType.Integer)
-      colList.Add("Higher Timeframe Trend Confirmation Value", enuFieldType.Single)
+      colList.Add("Time Controls", enuFieldType.enuFieldTypeBoolean)
+      colList.Add("Start Hour", enuFieldType.enuFieldTypeLong)
+      colList.Add("Start Minute", enuFieldType.enuFieldTypeLong)
+      colList.Add("End Hour", enuFieldType.enuFieldTypeLong)
+      colList.Add("End Minute", enuFieldType.enuFieldTypeLong)
+      colList.Add("Signal Quality", enuFieldType.enuFieldTypeBoolean)
+      colList.Add("Signal Quality Value", enuFieldType.enuFieldTypeSingle)
+      colList.Add("Trend Confirmation", enuFieldType.enuFieldTypeBoolean)
+      colList.Add("Trend Confirmation Value", enuFieldType.enuFieldTypeSingle)
+      colList.Add("Higher Timeframe Trend Confirmation", enuFieldType.enuFieldTypeBoolean)
+      colList.Add("Timeframe", enuFieldType.enuFieldTypeLong)
+      colList.Add("Higher Timeframe Trend Confirmation Value", enuFieldType.enuFieldTypeSingle)
 
     Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
       LogError(Ex, Err.Number, Err.Description, Ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -775,7 +775,7 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
 
       'TIME CONTROLS
       If mbTimeControls = True Then
-        oTradePeriod = oDP.TradePeriod(enuPeriodicity.Intraday, 1)
+        oTradePeriod = oDP.TradePeriod(enuPeriodicity.enuPeriodMinutes, 1)
         lStartTime = New TimeSpan(mnStartHour, mnStartMinute, 0)
         lEndTime = New TimeSpan(mnEndHour, mnEndMinute, 0)
         adDate = oDP.ArrDate
@@ -1157,7 +1157,7 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
 
       Try
 
-        Return enumNotifyPriority.High
+        Return enumNotifyPriority.enuHighest2
 
       Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
         LogError(Ex, Err.Number, Err.Description, Ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -1194,7 +1194,7 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
   ''' </summary>
   Friend ReadOnly Property HigherTimeframesMethod() As enuHigherTimeframesMethod
     Get
-      Return enuHigherTimeframesMethod.Ascend
+      Return enuHigherTimeframesMethod.enuAlign
     End Get
   End Property
 

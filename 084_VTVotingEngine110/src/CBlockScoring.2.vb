@@ -145,30 +145,30 @@ Partial Public Class CBlockScoring
             ' When neither collecting nor retraining, a data collection pass is turned into a
             ' plain scoring pass. After that, the next check exits on every other pass in that
             ' mode, and exits on every pass when there are fewer than two inputs.
-            If Not mbCollect And Not mbRetrain And nPass = enuNeuralNetworkPass.enuDataCollection Then nPass = enuNeuralNetworkPass.enuNotNet
+            If Not mbCollect And Not mbRetrain And nPass = enuNeuralNetworkPass.enuCollectData Then nPass = enuNeuralNetworkPass.enuAnalyze
 
             ' Is there data to analyze?
-            If mcolInputs.Count < 2 Or (Not mbCollect And Not mbRetrain And nPass <> enuNeuralNetworkPass.enuNotNet) Then Exit Sub
+            If mcolInputs.Count < 2 Or (Not mbCollect And Not mbRetrain And nPass <> enuNeuralNetworkPass.enuAnalyze) Then Exit Sub
 
             ' What is the pass through the data
             Select Case nPass
-                Case enuNeuralNetworkPass.enuInitializeData
+                Case enuNeuralNetworkPass.enuCollectDataInitialize
                     InitializeDataCollection()
 
                 Case enuNeuralNetworkPass.enuTrainPerSymbol
                     TrainPerSymbol(oSymbol)
 
-                Case enuNeuralNetworkPass.enuDataCollection
+                Case enuNeuralNetworkPass.enuCollectData
                     PerformDataCollection(oDP, lStartRec, lNumRec, tSettings, oSymbol, oResult, oSignals)
 
-                Case enuNeuralNetworkPass.enuTestDataCollection
+                Case enuNeuralNetworkPass.enuCollectDataFinalize
                     ' This block does nothing on the test data collection pass.
                     Exit Sub
 
-                Case enuNeuralNetworkPass.enuTraining
+                Case enuNeuralNetworkPass.enuTrain
                     Train()
 
-                Case enuNeuralNetworkPass.enuNotNet ' Most common pass
+                Case enuNeuralNetworkPass.enuAnalyze ' Most common pass
                     If oSignals Is Nothing Then
                         sFileKey = oDP.Symbol & ";" & nPeriodicity & ";" & nCompression.ToString
                         ' A cached result counts only when all three dictionaries hold the key and
@@ -246,7 +246,7 @@ Partial Public Class CBlockScoring
             Dim sNativeErrorInfo As String = String.Empty
 
             Try
-                Return enumNotifyPriority.enumNotifyImportant
+                Return enumNotifyPriority.enuHighest2
             Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrorInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeErrorInfo)
             End Try
@@ -298,7 +298,7 @@ Partial Public Class CBlockScoring
         modAIUtils.InitStops(oIni, msStrategyPath, moTradePlans, moStops, moStopNBar, moStopNPP, mbTradePlan, bInitStops)
 
         ' Initialize inputs data structure
-        modAIUtils.InitInputs(mdtNNInputs, mdtSystemParams, enuAIType.enuNN, False, mcolInputs)
+        modAIUtils.InitInputs(mdtNNInputs, mdtSystemParams, modAITypes.enuAIType.enuNeuralNetwork, False, mcolInputs)
 
         ' Which trades do we take
         Dim fScoreCutoff As Single = oIni.LoadData("ScoreCutoff", "Value", 0.0)
@@ -316,7 +316,7 @@ Partial Public Class CBlockScoring
         mbRetrain = oIni.LoadData("Train", "Value", True)
         mbCollect = oIni.LoadData("Samples", "Collect", False)
         ' The same target type applies to global and local training.
-        mnTargetType = oIni.LoadData("TargetType", "Value", CNeuralNetwork.enuTargetType.enuTriPeak) 'applies to global and local
+        mnTargetType = oIni.LoadData("TargetType", "Value", CNeuralNetwork.enuTargetType.enuProfit) 'applies to global and local
         ' With neither key present, the start date defaults to today and the end date to 1/1/1970.
         mdTrainDateStart = oIni.LoadData("Samples", "StartDate", Today)
         mdTrainDateEnd = oIni.LoadData("Samples", "EndDate", #1/1/1970#)
@@ -329,7 +329,7 @@ Partial Public Class CBlockScoring
         msVBATargetshort = oIni.LoadData("Settings", "VBATargetShort", "")
 
         ' Cluster settings
-        mnClusterMethod = oIni.LoadData("Settings", "ClusterMethod", enuClusterMethod.enuGenetic)
+        mnClusterMethod = oIni.LoadData("Settings", "ClusterMethod", enuClusterMethod.enuAverage)
 
     End Sub
 
@@ -548,7 +548,7 @@ Partial Public Class CBlockScoring
             oNN.Automatic = oIni.LoadData("Settings", "Automatic" & sNL, True)
             oNN.Inputs = oIni.LoadData("Settings", "Inputs" & sNL, 0)
             oNN.ExtraLayer = oIni.LoadData("Settings", "ExtraLayer" & sNL, False)
-            oNN.TransferFunction = oIni.LoadData("Settings", "TransferFunction" & sNL, CNeuralNetwork.enuTransferFunction.enuTanHMod)
+            oNN.TransferFunction = oIni.LoadData("Settings", "TransferFunction" & sNL, CNeuralNetwork.enuTransferFunction.enuHyperbolicTangent)
             oNN.HiddenNeurons = oIni.LoadData("Settings", "HiddenNeurons" & sNL, 10)
             oNN.HiddenNeuronsTwo = oIni.LoadData("Settings", "HiddenNeuronsExtra" & sNL, 10)
             oNN.MaxSamples = oIni.LoadData("Settings", "MaxSamples" & sNL, 1000)
@@ -567,7 +567,7 @@ Partial Public Class CBlockScoring
             oNN.GeneralizationSamples = oIni.LoadData("Convergence", "GeneralizationSamples", 10)
 
             ' Training Settings
-            oNN.TrainFor = oIni.LoadData("Settings", "TrainFor", CNeuralNetwork.enuTrainFor.enuTarget)
+            oNN.TrainFor = oIni.LoadData("Settings", "TrainFor", CNeuralNetwork.enuTrainFor.enuBoth)
             oNN.BackTest = oIni.LoadData("TrainPeriod", "BackTest", True)
             oNN.BarsPriorTo = oIni.LoadData("TrainPeriod", "NumBars", 1000)
             oNN.LastDate = oIni.LoadData("TrainPeriod", "LastDate", Today)
@@ -576,7 +576,7 @@ Partial Public Class CBlockScoring
 
             ' Dynamic
             oNN.Dynamic = oIni.LoadData("Settings", "Dynamic", False)
-            oNN.DynamicStep = oIni.LoadData("Settings", "DynamicStep", CNeuralNetwork.enuDynamicStepType.enuDay)
+            oNN.DynamicStep = oIni.LoadData("Settings", "DynamicStep", CNeuralNetwork.enuDynamicStepType.enuDaily)
 
             ' Cluster
             oNN.Cluster = oIni.LoadData("Settings", "Cluster", False)
@@ -587,7 +587,7 @@ Partial Public Class CBlockScoring
             oNN.Discretize = oIni.LoadData("Preprocessing", "Discretize", False)
             oNN.NumBins = oIni.LoadData("Preprocessing", "NumBins", 10)
             oNN.DataMining = oIni.LoadData("Preprocessing", "DataMining", False)
-            oNN.RescaleMethod = oIni.LoadData("Preprocessing", "RescaleMethod", CNeuralNetwork.enuRescaleMethod.enuMinMax)
+            oNN.RescaleMethod = oIni.LoadData("Preprocessing", "RescaleMethod", CNeuralNetwork.enuRescaleMethod.enuLinear)
             oNN.SamplesOutOfRange = oIni.LoadData("Preprocessing", "RescalingRange", 10)
 
             ' Manual

@@ -294,7 +294,7 @@ Partial Public Class CBlockScoring
         Dim sTable As String
 
         If bLong Then
-            If moLongNN.TrainFor = enuTrainFor.mShort Then
+            If moLongNN.TrainFor = enuTrainFor.enuShort Then
                 nSamples = 0
                 Return False
             End If
@@ -302,7 +302,7 @@ Partial Public Class CBlockScoring
         Else
             ' Both sides read TrainFor from the long network only, because only that value is
             ' saved.
-            If moLongNN.TrainFor = enuTrainFor.mLong Then
+            If moLongNN.TrainFor = enuTrainFor.enuLong Then
                 nSamples = 0
                 Return False
             End If
@@ -407,21 +407,21 @@ Partial Public Class CBlockScoring
 
             dtNewTradeDate = oDP.get_TradePeriod(oDP.Periodicity, oDP.Compression).NextTradeDate(dtTradeDate)
             Select Case moLongNN.DynamicStep
-                Case CNeuralNetwork.enuDynamicStepType.mDaily
+                Case CNeuralNetwork.enuDynamicStepType.enuDaily
                     bCalc = (dtTradeDate.DayOfYear <> dtNewTradeDate.DayOfYear)
-                Case CNeuralNetwork.enuDynamicStepType.mWeekly
+                Case CNeuralNetwork.enuDynamicStepType.enuWeekly
                     ' DayOfWeek counts from Sunday as 0, so a decrease means the next trade date
                     ' falls in a new week. Example: Friday (5) to Monday (1).
                     bCalc = (dtTradeDate.DayOfWeek > dtNewTradeDate.DayOfWeek)
-                Case CNeuralNetwork.enuDynamicStepType.mMonthly
+                Case CNeuralNetwork.enuDynamicStepType.enuMonthly
                     ' A smaller day number means the month has rolled over. Example: day 30 to day
                     ' 2.
                     bCalc = (dtTradeDate.Day > dtNewTradeDate.Day)
-                Case CNeuralNetwork.enuDynamicStepType.mQuarterly
+                Case CNeuralNetwork.enuDynamicStepType.enuQuarterly
                     bCalc = (dtTradeDate.Day > dtNewTradeDate.Day) And (dtNewTradeDate.Month = 1 Or dtNewTradeDate.Month = 4 Or dtNewTradeDate.Month = 7 Or dtNewTradeDate.Month = 10)
-                Case CNeuralNetwork.enuDynamicStepType.mSemi
+                Case CNeuralNetwork.enuDynamicStepType.enuBiyearly
                     bCalc = (dtTradeDate.Day > dtNewTradeDate.Day) And (dtNewTradeDate.Month = 1 Or dtNewTradeDate.Month = 7)
-                Case CNeuralNetwork.enuDynamicStepType.mYearly
+                Case CNeuralNetwork.enuDynamicStepType.enuYearly
                     bCalc = dtTradeDate.Year < dtNewTradeDate.Year
             End Select
 
@@ -462,8 +462,8 @@ Partial Public Class CBlockScoring
         Dim nNewTradeDays As Integer
         Dim dtToday As Date
 
-        If moLongNN Is Nothing OrElse moLongNN.Dynamic = False Then Return ZenveLor.enuAITrain.mRetrain
-        If matNN Is Nothing OrElse matNN.Length = 0 Then Return ZenveLor.enuAITrain.mRetrain
+        If moLongNN Is Nothing OrElse moLongNN.Dynamic = False Then Return ZenveLor.enuAITrain.enuAITrainFull
+        If matNN Is Nothing OrElse matNN.Length = 0 Then Return ZenveLor.enuAITrain.enuAITrainFull
 
         ' The starting value comes from network 0 whether it is trained or not. Later networks
         ' replace it only when they are trained and end later.
@@ -478,7 +478,7 @@ Partial Public Class CBlockScoring
 
         dtToday = Today
         ' Data that ends after today needs no new period.
-        If dtToday < dtLastData Then Return ZenveLor.enuAITrain.mContinue
+        If dtToday < dtLastData Then Return ZenveLor.enuAITrain.enuAITrainResumeTraining
 
         dtNewTradeDate = dtLastData.AddDays(1)
         ' Counts calendar days, not trade days, from the day after the last collected data. It
@@ -487,30 +487,30 @@ Partial Public Class CBlockScoring
         ' triggers on 1 Mar, at day 28 in a non-leap year.
         While dtNewTradeDate.Date <= dtToday.Date
             Select Case moLongNN.DynamicStep
-                Case CNeuralNetwork.enuDynamicStepType.mDaily
+                Case CNeuralNetwork.enuDynamicStepType.enuDaily
                     ' With daily steps, any full day after the last data triggers retraining.
                     bCalc = True
-                Case CNeuralNetwork.enuDynamicStepType.mWeekly
+                Case CNeuralNetwork.enuDynamicStepType.enuWeekly
                     bCalc = (nNewTradeDays >= 7 AndAlso dtNewTradeDate.DayOfWeek = DayOfWeek.Sunday)
-                Case CNeuralNetwork.enuDynamicStepType.mMonthly
+                Case CNeuralNetwork.enuDynamicStepType.enuMonthly
                     bCalc = (nNewTradeDays >= 28 AndAlso dtNewTradeDate.Day = 1)
-                Case CNeuralNetwork.enuDynamicStepType.mQuarterly
+                Case CNeuralNetwork.enuDynamicStepType.enuQuarterly
                     bCalc = (nNewTradeDays >= 28 AndAlso dtNewTradeDate.Day = 1) _
                              And (dtNewTradeDate.Month = 1 Or dtNewTradeDate.Month = 4 Or dtNewTradeDate.Month = 7 Or dtNewTradeDate.Month = 10)
-                Case CNeuralNetwork.enuDynamicStepType.mSemi
+                Case CNeuralNetwork.enuDynamicStepType.enuBiyearly
                     bCalc = (nNewTradeDays >= 28 AndAlso dtNewTradeDate.Day = 1) _
                              And (dtNewTradeDate.Month = 1 Or dtNewTradeDate.Month = 7)
-                Case CNeuralNetwork.enuDynamicStepType.mYearly
+                Case CNeuralNetwork.enuDynamicStepType.enuYearly
                     bCalc = (nNewTradeDays >= 365 AndAlso dtNewTradeDate.DayOfYear = 1)
             End Select
             If bCalc Then
-                Return ZenveLor.enuAITrain.mRetrain
+                Return ZenveLor.enuAITrain.enuAITrainFull
             End If
             dtNewTradeDate = dtNewTradeDate.AddDays(1)
             nNewTradeDays = nNewTradeDays + 1
         End While
 
-        Return ZenveLor.enuAITrain.mContinue
+        Return ZenveLor.enuAITrain.enuAITrainResumeTraining
 
     End Function
 
@@ -586,21 +586,21 @@ Partial Public Class CBlockScoring
             ' Dynamic, Global and Cluster are read from the long network only, and they decide the
             ' layout for both sides.
             If moLongNN.Dynamic Then
-                bDates = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.mDefault, Nothing, dtEndDataCollection, Nothing)
+                bDates = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuDate, Nothing, dtEndDataCollection, Nothing)
                 If bDates Then
                     nDatesLen = dtEndDataCollection.Length
                 End If
             End If
 
             If Not moLongNN.Global Then
-                bSymbols = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.mSymbol, sSymbol, Nothing, Nothing)
+                bSymbols = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuSymbol, sSymbol, Nothing, Nothing)
                 If bSymbols Then
                     nSymbolLen = sSymbol.Length
                 End If
             End If
 
             If moLongNN.Cluster Then
-                bIndividuals = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.mIndividual, Nothing, Nothing, nIndividual)
+                bIndividuals = moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuIndividual, Nothing, Nothing, nIndividual)
                 If bIndividuals Then
                     nIndividualLen = nIndividual.Length
                 End If

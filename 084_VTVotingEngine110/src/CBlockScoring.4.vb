@@ -31,7 +31,7 @@ Partial Public Class CBlockScoring
             Dim sSymbol As String
 
             sSymbol = oSymbol.Symbol
-            If oSymbol.SymbolType = enuSymbolType.ARM3 Then sSymbol = oSymbol.GetString("Commodity")
+            If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
 
             oData = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msStrategyPath)
             oData.Open()
@@ -196,13 +196,13 @@ Partial Public Class CBlockScoring
         anBarsInTrade(nRec) = nBarsInTrade
 
         Select Case mnTargetType
-            Case CNeuralNetwork.enuTargetType.enuProfitPct
+            Case CNeuralNetwork.enuTargetType.enuProfit
                 afTarget(nRec) = oTrade.fProfitPctGross
 
-            Case CNeuralNetwork.enuTargetType.enuAnnualPct
+            Case CNeuralNetwork.enuTargetType.enuAPR
                 afTarget(nRec) = oTrade.fAPR
 
-            Case CNeuralNetwork.enuTargetType.enuBoolean
+            Case CNeuralNetwork.enuTargetType.enuDirection
                 ' Win/loss target: 1 for any positive gross profit, 0 otherwise. A trade that
                 ' breaks even counts as 0.
                 afTarget(nRec) = IIf(oTrade.fProfitPctGross > 0, 1, 0)
@@ -228,18 +228,18 @@ Partial Public Class CBlockScoring
             Case CNeuralNetwork.enuTargetType.enuDirectionChanges
                 afTarget(nRec) = DirectionChanges(nRec, nBarsInTrade, oDP)
 
-            Case CNeuralNetwork.enuTargetType.enuHurst
+            Case CNeuralNetwork.enuTargetType.enuHurstExponent
                 afTarget(nRec) = HurstExponent(nRec, nBarsInTrade, oDP, mfTargetParameter)
 
-            Case CNeuralNetwork.enuTargetType.enuVBA
+            Case CNeuralNetwork.enuTargetType.enuOmniLanguageFormula
                 afTarget(nRec) = VBATarget(bLong, nRec, nBarsInTrade, oDP, msVBARootName)
 
-            Case CNeuralNetwork.enuTargetType.enuAlphaTick
+            Case CNeuralNetwork.enuTargetType.enuTickProfit
                 ' Result in ticks, sign-flipped for shorts. Example: entry 100, exit 100.5, tick
                 ' 0.25 gives +2 long and -2 short. When the tick size is 0, mfTargetParameter is
                 ' used as the tick size.
                 afTarget(nRec) = ((oTrade.fExitValue - oTrade.fEntryValue) / IIf(oDP.TickSize <> 0, oDP.TickSize, mfTargetParameter)) * IIf(bLong, 1, -1)
-            Case CNeuralNetwork.enuTargetType.enuAlphaTickCap
+            Case CNeuralNetwork.enuTargetType.enuPositiveTickProfit
                 ' Same as enuAlphaTick but floored at 0, so losing trades all map to 0.
                 afTarget(nRec) = Math.Max(0, ((oTrade.fExitValue - oTrade.fEntryValue) / IIf(oDP.TickSize <> 0, oDP.TickSize, mfTargetParameter)) * IIf(bLong, 1, -1))
             Case Else
@@ -338,10 +338,10 @@ Partial Public Class CBlockScoring
                                     Not mnTargetType = CNeuralNetwork.enuTargetType.enuNetRange And
                                     Not mnTargetType = CNeuralNetwork.enuTargetType.enuRangeSignChanges And
                                     Not mnTargetType = CNeuralNetwork.enuTargetType.enuDirectionChanges And
-                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuHurst And
-                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuVBA And
-                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTick And
-                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTickCap And
+                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuHurstExponent And
+                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuOmniLanguageFormula And
+                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuTickProfit And
+                                    Not mnTargetType = CNeuralNetwork.enuTargetType.enuPositiveTickProfit And
                                     Not mbTargetCutoff Then
                                 ' Only percentage-style targets with no cutoff are clamped to
                                 ' 0..100. Range, tick, Hurst and VBA targets keep their raw scale.
@@ -361,11 +361,11 @@ Partial Public Class CBlockScoring
                                 mnTargetType = CNeuralNetwork.enuTargetType.enuNetRange Or _
                                 mnTargetType = CNeuralNetwork.enuTargetType.enuRangeSignChanges Or _
                                 mnTargetType = CNeuralNetwork.enuTargetType.enuDirectionChanges Or _
-                                mnTargetType = CNeuralNetwork.enuTargetType.enuHurst Or _
-                                mnTargetType = CNeuralNetwork.enuTargetType.enuVBA Or _
-                                mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTick Or _
-                                mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTickCap Then
-                                If mnTargetType = CNeuralNetwork.enuTargetType.enuHurst Then
+                                mnTargetType = CNeuralNetwork.enuTargetType.enuHurstExponent Or _
+                                mnTargetType = CNeuralNetwork.enuTargetType.enuOmniLanguageFormula Or _
+                                mnTargetType = CNeuralNetwork.enuTargetType.enuTickProfit Or _
+                                mnTargetType = CNeuralNetwork.enuTargetType.enuPositiveTickProfit Then
+                                If mnTargetType = CNeuralNetwork.enuTargetType.enuHurstExponent Then
                                     ' A Hurst prediction is scaled by 100 to match the score
                                     ' scale.
                                     nTarget = afPrediction(nRec) * 100
@@ -376,11 +376,11 @@ Partial Public Class CBlockScoring
 
                             ' With a cutoff enabled, the score becomes a prediction expressed in
                             ' tick units.
-                            If mbTargetCutoff And Not mnTargetType = CNeuralNetwork.enuTargetType.enuHurst Then
+                            If mbTargetCutoff And Not mnTargetType = CNeuralNetwork.enuTargetType.enuHurstExponent Then
                                 If mnTargetType = CNeuralNetwork.enuTargetType.enuRange Or _
                                     mnTargetType = CNeuralNetwork.enuTargetType.enuNetRange Or _
-                                    mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTick Or _
-                                    mnTargetType = CNeuralNetwork.enuTargetType.enuAlphaTickCap Then
+                                    mnTargetType = CNeuralNetwork.enuTargetType.enuTickProfit Or _
+                                    mnTargetType = CNeuralNetwork.enuTargetType.enuPositiveTickProfit Then
                                     ' These targets are already in ticks, so only the multiplier
                                     ' applies. Example: a prediction of 12 with multiplier 4 gives
                                     ' 3.
@@ -446,9 +446,9 @@ Partial Public Class CBlockScoring
         PerformRescale = True
 
         For nInput = 1 To mcolInputs.Count
-            If anSignalTypes(nInput) = enuAISignalType.Shared Or _
-                (bLong And anSignalTypes(nInput) = enuAISignalType.Long) Or _
-                (Not bLong And anSignalTypes(nInput) = enuAISignalType.Short) Then
+            If anSignalTypes(nInput) = modAITypes.enuAISignalType.enuBoth Or _
+                (bLong And anSignalTypes(nInput) = modAITypes.enuAISignalType.enuLong) Or _
+                (Not bLong And anSignalTypes(nInput) = modAITypes.enuAISignalType.enuShort) Then
 
                 ' The range check only runs when mnIgnoreSamples > 0. One out-of-range input makes
                 ' the whole result False, but every input is still rescaled.
@@ -522,7 +522,7 @@ Partial Public Class CBlockScoring
             ' For global networks the symbol is not compared, so any symbol can use them.
             If bPerform And Not moLongNN.Global Then
                 sSymbol = oSymbol.Symbol
-                If oSymbol.SymbolType = enuSymbolType.ARM3 Then sSymbol = oSymbol.GetString("Commodity")
+                If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
                 bPerform = bPerform And sSymbol = matNN(nSymbol).Symbol
             End If
             ' A dynamic network only applies to bars on or after the end of its data collection.
@@ -579,7 +579,7 @@ Partial Public Class CBlockScoring
         ReDim asInfo(2, nStartRec + nNumRec)
 
         Dim sSymbol As String = oSymbol.Symbol
-        If oSymbol.SymbolType = enuSymbolType.ARM3 Then sSymbol = oSymbol.GetString("Commodity")
+        If oSymbol.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sSymbol = oSymbol.GetString("Commodity")
 
         For nRec = nStartRec To nStartRec + nNumRec - 1
             ' The trade must finish inside the window. Example: with nStartRec 0, nNumRec 100 and
@@ -612,7 +612,7 @@ Partial Public Class CBlockScoring
                         oInput = DirectCast(mcolInputs(nInput), TypeInput)
 
                         'Ensure Input is Correct Type
-                        If oInput.nSignal <> IIf(bLong, enuAISignalType.Short, enuAISignalType.Long) Then
+                        If oInput.nSignal <> IIf(bLong, modAITypes.enuAISignalType.enuShort, modAITypes.enuAISignalType.enuLong) Then
                             nExportInput += 1
                             afFormatData(nExportInput, nIndex) = afData(nInput, nRec)
 

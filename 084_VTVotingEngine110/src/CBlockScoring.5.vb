@@ -93,8 +93,8 @@ Partial Public Class CBlockScoring
             bBackfill = (oSignals.NumChildSignals <= 0)
         End If
 
-        Dim bLongTraining As Boolean = (moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.OnlyShort)
-        Dim bShortTraining As Boolean = (moShortNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.OnlyLong)
+        Dim bLongTraining As Boolean = (moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuShort)
+        Dim bShortTraining As Boolean = (moShortNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuLong)
 
         ' With child signals present but none voted, there is nothing to score.
         If Not bBackfill And anSigRec Is Nothing Then Exit Sub
@@ -240,7 +240,7 @@ Partial Public Class CBlockScoring
             ' recorded side.
             If modAIUtils.IsVotedRec(oProbe.Rec, anSignalRecs, anSignalEvents, bProbeLong) Then
                 oProbe.LongSig = bProbeLong
-                nSignalProbe = CType(IIf(oProbe.LongSig, ZenveLor.enuSignals.eLong, ZenveLor.enuSignals.eShort), ZenveLor.enuSignals)
+                nSignalProbe = CType(IIf(oProbe.LongSig, ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort), ZenveLor.enuSignals)
                 If bLongTraining AndAlso oProbe.LongSig Then
                     oProbe = oProbeL
                     fPrediction = afLongScoreActual(oProbe.Rec)
@@ -295,7 +295,7 @@ Partial Public Class CBlockScoring
         ' If no inputs could be uploaded, neither side saves anything.
         If Not modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afFinalLongScore, Nothing, , , mcolTimeframes, Nothing, Nothing) Then Exit Sub
 
-        If Me.moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.OnlyShort Then
+        If Me.moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuShort Then
             Dim afLongScoreActual() As Single = Nothing
             Dim afLongTargetActual() As Integer = Nothing
 
@@ -308,7 +308,7 @@ Partial Public Class CBlockScoring
             End If
         End If
 
-        If Me.moShortNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.OnlyLong Then
+        If Me.moShortNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuLong Then
             Dim afShortTargetActual() As Integer = Nothing
             Dim afShortScoreActual() As Single = Nothing
 
@@ -365,16 +365,16 @@ Partial Public Class CBlockScoring
                     ' A percent target is scaled by 100, so 0.025 becomes 2.5. The listed types
                     ' are already in score units. Every other type is rescaled through the network
                     ' first and then scaled by 100.
-                    If Me.mnTargetType = CNeuralNetwork.enuTargetType.TargetentPercent Then
+                    If Me.mnTargetType = CNeuralNetwork.enuTargetType.enuPositiveTickProfit Then
                         afActualScore(n) = afActualValue(n) * 100
-                    ElseIf Me.mnTargetType = CNeuralNetwork.enuTargetType.ManattanDistance Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.PerfectTrades Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.TargetInTicks Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.Swing2Pivots Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.ProfitLoss Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.WinningPercent Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.ScoreKMeans Or _
-                        Me.mnTargetType = CNeuralNetwork.enuTargetType.PerfectTradesPercent Then
+                    ElseIf Me.mnTargetType = CNeuralNetwork.enuTargetType.enuRange Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuNetRange Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuTickProfit Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuExcursion Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuProfit Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuDirection Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuDirectionChanges Or _
+                        Me.mnTargetType = CNeuralNetwork.enuTargetType.enuRangeSignChanges Then
                         afActualScore(n) = afActualValue(n)
                     Else
                         afActualScore(n) = oNN.Rescale(afActualValue(n), oNN.Inputs) * 100
@@ -452,7 +452,7 @@ Partial Public Class CBlockScoring
             ' The whole series is scored so the probed record gets the same cutoffs and signal
             ' filtering as a normal run.
             Score(oDP, 0, oDP.NumRec, tSettings, oSignals, oDP.Periodicity, oSymbol, nSignalProbe, nScoreProbe, fPrediction, oProbe, anScoreLong, anScoreShort)
-            oProbe.LongSig = CBool(IIf(nSignalProbe = ZenveLor.enuSignals.eLong, True, False))
+            oProbe.LongSig = CBool(IIf(nSignalProbe = ZenveLor.enuSignals.enuSignalsLong, True, False))
 
             ' An empty result list means there is nothing to show, and no dialog appears.
             If oProbe.AIResults.Count = 0 Then Exit Sub
@@ -464,9 +464,9 @@ Partial Public Class CBlockScoring
 
                     ' Inputs tagged for the opposite side are skipped, so the two indexes drift
                     ' apart.
-                    If (oProbe.LongSig And Not .nSignal = VelnoMex.modAITypes.enuAISignalType.eShort) Or _
-                    (Not oProbe.LongSig And Not .nSignal = VelnoMex.modAITypes.enuAISignalType.eLong) Then
-                        If CType(mcolInputs.Item(n + 1), modAIUtils.TypeInput).nType = VelnoMex.modAITypes.enuAIMeasurementType.eBoolean Then
+                    If (oProbe.LongSig And Not .nSignal = VelnoMex.modAITypes.enuAISignalType.enuShort) Or _
+                    (Not oProbe.LongSig And Not .nSignal = VelnoMex.modAITypes.enuAISignalType.enuLong) Then
+                        If CType(mcolInputs.Item(n + 1), modAIUtils.TypeInput).nType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary Then
                             oProbe.AIResults.Item(nInputCount).BoolOperator = True
                         Else
                             oProbe.AIResults.Item(nInputCount).BoolOperator = False
@@ -482,7 +482,7 @@ Partial Public Class CBlockScoring
             oSignals.VotedSignals(oDP.Periodicity, oDP.Compression, anSigEvent, anSigRec, anOrderExec, anOrderSignal)
 
             ' Any probe result other than a long signal takes the short branch.
-            If nSignalProbe = ZenveLor.enuSignals.eLong Then
+            If nSignalProbe = ZenveLor.enuSignals.enuSignalsLong Then
                 CalculateActualScore(oDP, nRec, oSymbol, tSettings, oResult, True, anOrderExec, afActualTarget, afActualScore)
                 oNN = LoadLocalNetwork(True, oSymbol, oDP.Date(nRec), 0, dtTradeDate)
                 If oNN Is Nothing Then

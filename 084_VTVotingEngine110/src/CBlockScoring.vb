@@ -12,7 +12,7 @@ Imports VTNeuralNetworkSolver110
 Imports System.Runtime.Serialization
 Imports System.Xml.Serialization
 Imports System.ComponentModel
-Imports System.Data.OleDb
+Imports OleDb
 
 
 Partial Public Class CBlockScoring
@@ -22,7 +22,7 @@ Partial Public Class CBlockScoring
 
 #Region "Serialization"
 
-  Public Overloads Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+  Public Overloads Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
 
     ' <comment>
     ' This is the first code executed by the Strategy Maker when the user expands
@@ -102,7 +102,7 @@ Partial Public Class CBlockScoring
 
       CreateAllTables(oADOConn2, oIni)
       ValidateTables(oADOConn2)
-      UpdateMeasurements(oADOConn2, msUniqueID, modAITypes.enuAIType.eNeuralNetwork, False)
+      UpdateMeasurements(oADOConn2, msUniqueID, modAITypes.enuAIType.enuNeuralNetwork, False)
 
       ' The inputs must be loaded before SaveInputScripts further down, which builds the scripts
       ' from mdtNNInputs.
@@ -116,7 +116,7 @@ Partial Public Class CBlockScoring
 
       InitializeNetworksFromDB(oIni)
 
-      SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, sVBAInputName, sStrategyName, modAITypes.enuAIType.eNeuralNetwork, True, True)
+      SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, sVBAInputName, sStrategyName, modAITypes.enuAIType.enuNeuralNetwork, True, True)
 
       ' #1/1/1970# is the default returned when no date is stored. On the first load it is
       ' replaced by the current time and written back, so later loads keep that stamp.
@@ -391,7 +391,7 @@ Partial Public Class CBlockScoring
         f.GetValues(mcolInputs, moStopNBar, moStopNPP, mnTargetType, mbRetrain, mfLongCutoff, mfShortCutoff, mbShowLongSettings, moLongNN, moShortNN, msSelectedSymbol, mnIgnoreSamples, msVBATargetLong, msVBATargetshort, mbCollect, mbTargetCutoff, mfTickMultiplier, mdSelectedDate, mnSelectedIndividual, mnClusterMethod)
 
         'Write out data tables for ini and turn INI into table data.
-        UpdateAIDataTables(mcolInputs, modAITypes.enuAIType.eNeuralNetwork, False, mdtNNInputs, mdtSystemParams)
+        UpdateAIDataTables(mcolInputs, modAITypes.enuAIType.enuNeuralNetwork, False, mdtNNInputs, mdtSystemParams)
 
         ' <Retain this code in all Option Blocks>
         If Not mbDirty Then
@@ -404,7 +404,7 @@ Partial Public Class CBlockScoring
       End If
 
       ' This always runs, because the scripts were deleted before the dialog opened.
-      SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, msVBARootName & "Input", sStrategyName, modAITypes.enuAIType.eNeuralNetwork, True, True)
+      SaveInputScripts(mdtNNInputs, msVBATargetLong, msVBATargetshort, msVBARootName, msVBARootName & "Input", sStrategyName, modAITypes.enuAIType.enuNeuralNetwork, True, True)
 
       oIni.Dispose()
       oIni = Nothing
@@ -522,11 +522,11 @@ Partial Public Class CBlockScoring
 
       ' These names are the keys SetParameters reads and must match them character for character,
       ' including "Ingore Samples".
-      colList.Add("Long Cutoff", enuFieldType.eParameter)
-      colList.Add("Short Cutoff", enuFieldType.eParameter)
-      colList.Add("Ingore Samples", enuFieldType.eMultiplier)
-      colList.Add("Cluster Method", enuFieldType.eMultiplier)
-      colList.Add("Filter Type", enuFieldType.eBoolean)
+      colList.Add("Long Cutoff", enuFieldType.enuFieldTypeSingle)
+      colList.Add("Short Cutoff", enuFieldType.enuFieldTypeSingle)
+      colList.Add("Ingore Samples", enuFieldType.enuFieldTypeLong)
+      colList.Add("Cluster Method", enuFieldType.enuFieldTypeLong)
+      colList.Add("Filter Type", enuFieldType.enuFieldTypeBoolean)
 
     Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & e, False)
@@ -644,7 +644,7 @@ Partial Public Class CBlockScoring
       Dim sVBAInputName = msVBARootName & "Input"
       ' The scripts are written under the base strategy's name, with no long or short target
       ' script.
-      SaveInputScripts(mdtNNInputs, Nothing, Nothing, msVBARootName, sVBAInputName, sBaseStrategy, modAITypes.enuAIType.eNeuralNetwork, True, True)
+      SaveInputScripts(mdtNNInputs, Nothing, Nothing, msVBARootName, sVBAInputName, sBaseStrategy, modAITypes.enuAIType.enuNeuralNetwork, True, True)
 
       ' The network tables are loaded here so that SaveSettings can copy them into the base
       ' strategy.

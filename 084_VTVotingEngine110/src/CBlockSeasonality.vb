@@ -72,21 +72,21 @@ Imports ZenveLor
             ' A period outside these cases leaves sRtn as Nothing. Concatenation then treats it as
             ' empty, so the text starts with the line break.
             Select Case mnSeasonalityPeriod
-                Case ZenveLor.enuSeasonalityPeriodicity.QuarterOfYear
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityQuarterly
                     sRtn = "Quarter of Year"
-                Case ZenveLor.enuSeasonalityPeriodicity.MonthOfYear
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityMonthly
                     sRtn = "Month of Year"
-                Case ZenveLor.enuSeasonalityPeriodicity.WeekOfYear
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
                     sRtn = "Week of Year"
-                Case ZenveLor.enuSeasonalityPeriodicity.WeekOfQuarter
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
                     sRtn = "Week of Quarter"
-                Case ZenveLor.enuSeasonalityPeriodicity.DayOfMonth
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
                     sRtn = "Day of Month"
-                Case ZenveLor.enuSeasonalityPeriodicity.DayOfWeek
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek
                     sRtn = "Day of Week"
-                Case ZenveLor.enuSeasonalityPeriodicity.HourOfWeek
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
                     sRtn = "Hour of Week"
-                Case ZenveLor.enuSeasonalityPeriodicity.HourOfDay
+                Case ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
                     sRtn = "Hour of Day"
             End Select
 
@@ -189,7 +189,7 @@ Imports ZenveLor
     End Sub
 
     Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, _
-                                      ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+                                      ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sNativeInfo As String = String.Empty
         Try
             Dim oIni As VelnoMex.CIni
@@ -371,9 +371,9 @@ Imports ZenveLor
         Try
             ' These names must match the keys read in SetParameters. SortedList.Add throws if
             ' colList already contains any of them.
-            colList.Add("Seasonality", ZenveLor.enuFieldType.eftList)
-            colList.Add("Seasonal Lookback", ZenveLor.enuFieldType.eftList)
-            colList.Add("Market Relative", ZenveLor.enuFieldType.eftYesNo)
+            colList.Add("Seasonality", ZenveLor.enuFieldType.enuFieldTypeLong)
+            colList.Add("Seasonal Lookback", ZenveLor.enuFieldType.enuFieldTypeLong)
+            colList.Add("Market Relative", ZenveLor.enuFieldType.enuFieldTypeBoolean)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

@@ -51,21 +51,21 @@ Partial Public Class CBlockStops
 				' too.
 				If gcolAllStops.Contains(sStop) Then 'only add stops object that exists
 					colTP1 = New SortedList
-					colTP1.Add("Enabled", enuFieldType.enuChar)
-					colTP1.Add("Optimize", enuFieldType.enuChar)
-					colTP1.Add("UseClosePrice", enuFieldType.enuChar)
-					colTP1.Add("Unit", enuFieldType.enuInteger)
+					colTP1.Add("Enabled", enuFieldType.enuFieldTypeBoolean)
+					colTP1.Add("Optimize", enuFieldType.enuFieldTypeBoolean)
+					colTP1.Add("UseClosePrice", enuFieldType.enuFieldTypeBoolean)
+					colTP1.Add("Unit", enuFieldType.enuFieldTypeLong)
 
 					'Get all the parameters
 					dRows = mdtStops.Rows(lTemp).GetChildRows("Parameters")
 
 					For I = 0 To dRows.Length - 1
 						colTP0 = New SortedList
-						colTP0.Add("Default", enuFieldType.enuNumeric)
-						colTP0.Add("Min", enuFieldType.enuNumeric)
-						colTP0.Add("Max", enuFieldType.enuNumeric)
-						colTP0.Add("Increment", enuFieldType.enuNumeric)
-						colTP0.Add("Optimized", enuFieldType.enuChar)
+						colTP0.Add("Default", enuFieldType.enuFieldTypeSingle)
+						colTP0.Add("Min", enuFieldType.enuFieldTypeSingle)
+						colTP0.Add("Max", enuFieldType.enuFieldTypeSingle)
+						colTP0.Add("Increment", enuFieldType.enuFieldTypeSingle)
+						colTP0.Add("Optimized", enuFieldType.enuFieldTypeBoolean)
 						' A parameter name already in the list is skipped; this includes a
 						' parameter named like the fixed keys "Enabled" or "Unit". The first
 						' occurrence wins.
@@ -129,7 +129,7 @@ Partial Public Class CBlockStops
 						' Separator and ignore entries have no settings, so they are skipped, but
 						' they still take up an index in the parameter arrays.
 						For I = 0 To oStop.NumParameters - 1
-							If (oStop.ParameterType(I) <> enuParamType.enuSeparator) And (oStop.ParameterType(I) <> enuParamType.enuIgnore) Then
+							If (oStop.ParameterType(I) <> enuParamType.enuParamTypeString) And (oStop.ParameterType(I) <> enuParamType.enuParamTypePlot) Then
 								If colParams.Contains(oStop.ParameterName(I)) = True Then
 									colTP1 = CType(colParams.Item(oStop.ParameterName(I)), SortedList)
 									' dRows is indexed by the stop's parameter number I, so the
@@ -263,7 +263,7 @@ Partial Public Class CBlockStops
 
 		Try
 			' Stops are drawn only on price-based plots.
-			If oPlot.PlotType <> enuPlotType.enuPriceBasedPlot Then Exit Sub
+			If oPlot.PlotType <> enuPlotType.enuPlotTypeStops Then Exit Sub
 
 			'get the voted signals
 			lVotedSignals = oSignals.VotedSignals(nPeriodicity, nCompression, anVoteLine, alRecordNumber, anRecord, anSignalInfo)
@@ -296,7 +296,7 @@ Partial Public Class CBlockStops
 				If (nSignal And &H100000) = 0 Then
 					eOrderSignal = OrderSignal(nSignal)
 					'if we in fact had valid signals in our vote line
-					If eOrderSignal <> enuSignals.enuNULL Then
+					If eOrderSignal <> enuSignals.enuSignalsNone Then
 						'get the orders at this recrod
 						oOrder = FindOrder(aOrders, lRecordNumber)
 						' An entry is drawn only where an order is found at that record; the
@@ -312,7 +312,7 @@ Partial Public Class CBlockStops
 				' an entry signal and a sell marker at the same record.
 				If (nSignal And &H1F0) <> 0 Then
 					'add Stop signal, note that this comes between vote lines, but goes through the entire vote line array
-					oSignalX.AddSignal(enuSignals.enuSell, lRecordNumber)
+					oSignalX.AddSignal(enuSignals.enuSignalsShort, lRecordNumber)
 				End If
 			Next lVL
 
@@ -435,9 +435,9 @@ Partial Public Class CBlockStops
 		Try
 			' Left click with no modifier opens the assistant, and shift+left opens the vote
 			' probe. All other button and shift combinations do nothing.
-			If nButton = enumTrackButton.enuLeft And nShift = enumTrackShift.enuCancel Then
+			If nButton = 1 And nShift = 0 Then
 				DoAssistant(oDP, oResult, tSettings)
-			ElseIf nButton = enumTrackButton.enuLeft And nShift = enumTrackShift.enuShift Then
+			ElseIf nButton = 1 And nShift = 1 Then
 				DoVoteProbe(oDP, oSignals, lRec)
 			End If
 		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sProcName)

@@ -74,7 +74,7 @@ Partial Public Class CBlockStops
          Dim sNativeInfo As String = String.Empty
 
          Try
-            VBAScriptNotifyPriority = enumNotifyPriority.enuLow
+            VBAScriptNotifyPriority = enumNotifyPriority.enuLowest
          Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
@@ -86,7 +86,7 @@ Partial Public Class CBlockStops
 
       Try
          ' Only stop scripts affect this block.
-         If nType <> ZenveLor.enumVBAScriptType.enuVBAStop Then Exit Sub
+         If nType <> ZenveLor.enumVBAScriptType.enuStop Then Exit Sub
          ' A Nothing path means no strategy has been loaded, so there is nothing to reload.
          If msStrategyPath Is Nothing Then Exit Sub
 
@@ -108,7 +108,7 @@ Partial Public Class CBlockStops
          ' One matching stop script is enough; the reload runs at most once per call however many
          ' scripts changed.
          For nCount = 0 To anType.Length - 1
-            If CInt(anType.GetValue(nCount)) = ZenveLor.enumVBAScriptType.enuVBAStop Then
+            If CInt(anType.GetValue(nCount)) = ZenveLor.enumVBAScriptType.enuStop Then
                bReload = True
                Exit For
             End If
@@ -208,7 +208,7 @@ Partial Public Class CBlockStops
          tStop.abOptimize(nCount) = False
 
          ' Boolean and string parameters keep zero in the numeric arrays.
-         If oStop.ParameterType(nCount) <> ZenveLor.enuParamType.Boolean And oStop.ParameterType(nCount) <> enuParamType.String Then
+         If oStop.ParameterType(nCount) <> ZenveLor.enuParamType.enuParamTypeBoolean And oStop.ParameterType(nCount) <> enuParamType.enuParamTypeString Then
             tStop.afDefParam(nCount) = oStop.ParameterValue(nCount)
             ' Min, max and default start equal with an increment of 1, so an unedited range covers
             ' only the current value.

@@ -39,7 +39,7 @@ Partial Public Class CBlockStops
         Dim sName As String
         Dim sObjectName As String
         Dim sMsg As String
-        Dim oRd As System.Data.OleDb.OleDbDataReader
+        Dim oRd As OleDb.OleDbDataReader
         Dim bEnabled As Boolean
         Dim oStop As CStopBase
         Dim bDeleted As Boolean
@@ -373,8 +373,8 @@ Partial Public Class CBlockStops
 				sObjectName = CStr(gcolAllStops(sName))
 
 				oStop = CVotingEngineLib.CreateStopObject(sObjectName)
-				oStop.Unit = enuPriceUnit.Pips
-				oStop.EntryCalcOption = INSStops.enuEntryCalcOptions.kForceCloseAtBrkOutBar
+				oStop.Unit = enuPriceUnit.enuPriceUnitPip
+				oStop.EntryCalcOption = INSStops.enuEntryCalcOptions.enuClose
 				oStop.UseClosePrice = True
 
 				tStopInfo = New TypeStopInfo(oStop)
@@ -422,16 +422,16 @@ Partial Public Class CBlockStops
         Dim nOptimizeBy As enuCalculationType
 
         ' The general OptimizeBy value is only the fallback when no entry-specific value is saved.
-        nOptimizeBy = oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.calcTrades))
+        nOptimizeBy = oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.enuCalculationTypeNetProfit))
 
-        mtEntryExecution.mnExecution = oIni.LoadData("Execution", "EntryExecution", CInt(enumEntryExecution.enuNextOpen))
+        mtEntryExecution.mnExecution = oIni.LoadData("Execution", "EntryExecution", CInt(enumEntryExecution.enuMarketOnOpen))
         If mtEntryExecution.mnExecution = enumEntryExecution.enuStopMarketDisabled Then
             ' verify that incorrect values are not saved in the VOT file
             ' market entries are no longer disabled but replaced by enuMarketOnClose
             mtEntryExecution.mnExecution = enumEntryExecution.enuMarketOnClose
         End If
         mtEntryExecution.mnOptimizeBy = oIni.LoadData("Execution", "OptimizeEntryBy", CInt(nOptimizeBy))
-        mtEntryExecution.mnEnterTrades = oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuMixed))
+        mtEntryExecution.mnEnterTrades = oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuBoth))
 
         ' The name combines the entry execution and the enter-trades setting.
         mtEntryExecution.msName = "Entry_" & mtEntryExecution.mnExecution.ToString & "_" & mtEntryExecution.mnEnterTrades.ToString
@@ -476,11 +476,11 @@ Partial Public Class CBlockStops
 
     Private Sub InitExitExecution(ByVal oIni As CIni)
 
-        mtExitExecution.mnExecution = oIni.LoadData("Execution", "ExitExecution", CInt(enumExitExecution.enuSpecificTime))
+        mtExitExecution.mnExecution = oIni.LoadData("Execution", "ExitExecution", CInt(enumExitExecution.enuMarketOnClose))
 
         ' Exit execution has no key of its own here and always uses the general OptimizeBy
         ' setting.
-        mtExitExecution.mnOptimizeBy = oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.calcTrades))
+        mtExitExecution.mnOptimizeBy = oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.enuCalculationTypeNetProfit))
 
         mtExitExecution.msName = "Exit_" & mtExitExecution.mnExecution.ToString
 

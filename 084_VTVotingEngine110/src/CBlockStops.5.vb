@@ -19,7 +19,7 @@ Partial Public Class CBlockStops
         Dim nOptimizeBy As enuCalculationType
 
         ' The general OptimizeBy setting serves only as the default for OptimizeReEntryBy.
-        nOptimizeBy = CType(oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.enuMaxProfit)), enuCalculationType)
+        nOptimizeBy = CType(oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.enuCalculationTypeNetProfit)), enuCalculationType)
         mtReEntryExecution.mnExecution = CType(oIni.LoadData("Execution", "ReEntryExecution", CInt(enumReEntryExecution.enuNone)), enumReEntryExecution)
         mtReEntryExecution.mnOptimizeBy = CType(oIni.LoadData("Execution", "OptimizeReEntryBy", CInt(nOptimizeBy)), enuCalculationType)
         ' The name follows the enum member name, e.g. "ReEntry_enuNone".
@@ -59,7 +59,7 @@ Partial Public Class CBlockStops
     ''' </summary>
     Private Sub InitDefaultEntryExecution()
         mtEntryExecution.mnExecution = enumEntryExecution.enuMarketOnClose
-        mtEntryExecution.mnOptimizeBy = enuCalculationType.enuMaxProfit
+        mtEntryExecution.mnOptimizeBy = enuCalculationType.enuCalculationTypeNetProfit
         mtEntryExecution.mnEnterTrades = enumEnterTrades.enuBoth
         ' The name builds into e.g. "Entry_enuMarketOnClose_enuBoth" and is the key for saved
         ' entry results.
@@ -78,13 +78,13 @@ Partial Public Class CBlockStops
     Private Sub InitDefaultExitExecution()
         ' OptimizeStop uses mnOptimizeBy as its criterion.
         mtExitExecution.mnExecution = enumExitExecution.enuMarketOnClose
-        mtExitExecution.mnOptimizeBy = enuCalculationType.enuMaxProfit
+        mtExitExecution.mnOptimizeBy = enuCalculationType.enuCalculationTypeNetProfit
         mtExitExecution.msName = "Exit_" & mtExitExecution.mnExecution.ToString
     End Sub
 
     Private Sub InitDefaultReEntryExecution()
         mtReEntryExecution.mnExecution = enumReEntryExecution.enuNone
-        mtReEntryExecution.mnOptimizeBy = enuCalculationType.enuMaxProfit
+        mtReEntryExecution.mnOptimizeBy = enuCalculationType.enuCalculationTypeNetProfit
         mtReEntryExecution.msName = "ReEntry_" & mtReEntryExecution.mnExecution.ToString
         mtReEntryExecution.mnNumParam = 0
         ReDim mtReEntryExecution.abOptimize(0 To (mtReEntryExecution.mnNumParam - 1))
@@ -284,7 +284,7 @@ Partial Public Class CBlockStops
         oStop = DirectCast(oListArgs.Item("Stop"), CStopBase)
 
         For i = 0 To (oStop.NumParameters - 1)
-            If (oStop.ParameterType(i) <> enuParamType.enuToggle) And (oStop.ParameterType(i) <> enuParamType.enuFileQuote) Then
+            If (oStop.ParameterType(i) <> enuParamType.enuParamTypeBoolean) And (oStop.ParameterType(i) <> enuParamType.enuParamTypeString) Then
                 'Categories and files should not be optimized
                 oStop.ParameterValue(i) = afParams(i)
             End If
@@ -300,7 +300,7 @@ Partial Public Class CBlockStops
     Private Sub SetStopParams(ByVal oStop As CStopBase, ByVal afParam() As Single)
         Dim i As Int32
         For i = 0 To (oStop.NumParameters - 1)
-            If (oStop.ParameterType(i) <> enuParamType.enuToggle) And (oStop.ParameterType(i) <> enuParamType.enuFileQuote) Then
+            If (oStop.ParameterType(i) <> enuParamType.enuParamTypeBoolean) And (oStop.ParameterType(i) <> enuParamType.enuParamTypeString) Then
                 'Categories and files should not be optimized
                 oStop.ParameterValue(i) = afParam(i)
             End If

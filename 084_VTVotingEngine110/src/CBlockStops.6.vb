@@ -136,8 +136,8 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
 
           ' A NoExitGenerated or VirtualExit flag means the position is still open at the last
           ' bar. The plan then reads "In Trade" instead of an exit signal name.
-          If (oOrder.nExitExecution And enumExitExecution.enuNoExitGenerated) = enumExitExecution.enuNoExitGenerated Or _
-             (oOrder.nExitExecution And enumExitExecution.enuVirtualExit) = enumExitExecution.enuVirtualExit Then
+          If (oOrder.nExitExecution And enuStops.enuStopEndOfData) = enuStops.enuStopEndOfData Or _
+             (oOrder.nExitExecution And enuStops.enuStopGENERATED) = enuStops.enuStopGENERATED Then
             .sCondition = "In Trade"
           Else
             .sCondition = modSignals.SigExitName(anSig(oOrder.nSigExitRec))
@@ -163,8 +163,8 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .nStep = 1
           .nLegID = 1                                  'indicate pair or mtf leg
 
-          If (oOrder.nExitExecution And enumExitExecution.enuNoExitGenerated) = enumExitExecution.enuNoExitGenerated Or _
-             (oOrder.nExitExecution And enumExitExecution.enuVirtualExit) = enumExitExecution.enuVirtualExit Then
+          If (oOrder.nExitExecution And enuStops.enuStopEndOfData) = enuStops.enuStopEndOfData Or _
+             (oOrder.nExitExecution And enuStops.enuStopGENERATED) = enuStops.enuStopGENERATED Then
             .sCondition = "In Trade"
           Else
             .sCondition = modSignals.SigExitName(anSig(oOrder.nSigExitRec))
@@ -175,11 +175,11 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
         End With
 
         'total profit % gross/net for each leg separately
-        oProfit1.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP1.ProfitData, (oOrder.aoOrderTradePlan(0).fCommissions + oOrder.aoOrderTradePlan(2).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuPositive, enuSigSign.enuNegative), enuSigSign), _
+        oProfit1.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP1.ProfitData, (oOrder.aoOrderTradePlan(0).fCommissions + oOrder.aoOrderTradePlan(2).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuLong, enuSigSign.enuShort), enuSigSign), _
                             oOrder.nEntryRec, oOrder.aoOrderTradePlan(0).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(2).fPrice)
         ' Each leg's commissions are its entry plus exit plan commissions. Both legs pass the
         ' order's own direction sign.
-        oProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, (oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuPositive, enuSigSign.enuNegative), enuSigSign), _
+        oProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, (oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuLong, enuSigSign.enuShort), enuSigSign), _
                             oOrder.nEntryRec, oOrder.aoOrderTradePlan(1).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(3).fPrice)
 
         'calculate capital invested during the order
@@ -188,7 +188,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
 
         ' Capital per leg: futures use price times price factor, and other types use margin when
         ' UseMargin is set, otherwise price. A future at 100 with a factor of 50 counts as 5000.
-        If (oDP.PairDP1.ProfitData.SymbolType = enuSymbolType.enuFutures) Then
+        If (oDP.PairDP1.ProfitData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
           dGross1 = (oOrder.aoOrderTradePlan(0).fPrice * oDP.PairDP1.ProfitData.PriceFactor)
         Else
           If (oDP.PairDP1.ProfitData.UseMargin = True) Then
@@ -197,7 +197,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
             dGross1 = oOrder.aoOrderTradePlan(0).fPrice
           End If
         End If
-        If (oDP.PairDP2.ProfitData.SymbolType = enuSymbolType.enuFutures) Then
+        If (oDP.PairDP2.ProfitData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
           dGross2 = (oOrder.aoOrderTradePlan(1).fPrice * oDP.PairDP2.ProfitData.PriceFactor)
         Else
           If (oDP.PairDP2.ProfitData.UseMargin = True) Then
@@ -258,8 +258,8 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .dMargin = oDP.ProfitData.Margin
           .nStep = 1
 
-          If (oOrder.nExitExecution And enumExitExecution.enuNoExitGenerated) = enumExitExecution.enuNoExitGenerated Or _
-             (oOrder.nExitExecution And enumExitExecution.enuVirtualExit) = enumExitExecution.enuVirtualExit Then
+          If (oOrder.nExitExecution And enuStops.enuStopEndOfData) = enuStops.enuStopEndOfData Or _
+             (oOrder.nExitExecution And enuStops.enuStopGENERATED) = enuStops.enuStopGENERATED Then
             .sCondition = "In Trade"
           Else
             .sCondition = modSignals.SigExitName(anSig(oOrder.nSigExitRec))
@@ -272,7 +272,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
         'total commissions of entry and exit
         dCommissions = oOrder.aoOrderTradePlan(0).fCommissions + oOrder.aoOrderTradePlan(1).fCommissions
 
-        oProfit1.Calculate(anTBO, nNumBarsPerYear, oDP.ProfitData, dCommissions, CType(IIf(oOrder.bLong, enuSigSign.enuPositive, enuSigSign.enuNegative), enuSigSign), _
+        oProfit1.Calculate(anTBO, nNumBarsPerYear, oDP.ProfitData, dCommissions, CType(IIf(oOrder.bLong, enuSigSign.enuLong, enuSigSign.enuShort), enuSigSign), _
                             oOrder.nEntryRec, oOrder.fEntryValue, oOrder.nExitRec, oOrder.fExitValue)
 
         'return on investment for the whole order
@@ -349,20 +349,20 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
     For i = nEntryRec + 1 To nExitRec - 1
 
       If bLong Then
-        If (bUseRepeatingSignals And (anSig(i) = enuSignal.Long)) Then
-          anSig(i) = enuSignal.LongRepeating
-        ElseIf (bAllTrades And (anSig(i) = enuSignal.Long)) Then
-          anSig(i) = enuSignal.Long
+        If (bUseRepeatingSignals And (anSig(i) = enuSignals.enuSignalsLong)) Then
+          anSig(i) = enuSignals.enuSignalsReinforcingLong
+        ElseIf (bAllTrades And (anSig(i) = enuSignals.enuSignalsLong)) Then
+          anSig(i) = enuSignals.enuSignalsLong
         Else
-          anSig(i) = enuSignal.None
+          anSig(i) = enuSignals.enuSignalsNone
         End If
       Else
-        If (bUseRepeatingSignals And (anSig(i) = enuSignal.Short)) Then
-          anSig(i) = enuSignal.ShortRepeating
-        ElseIf (bAllTrades And (anSig(i) = enuSignal.Short)) Then
-          anSig(i) = enuSignal.Short
+        If (bUseRepeatingSignals And (anSig(i) = enuSignals.enuSignalsShort)) Then
+          anSig(i) = enuSignals.enuSignalsReinforcingShort
+        ElseIf (bAllTrades And (anSig(i) = enuSignals.enuSignalsShort)) Then
+          anSig(i) = enuSignals.enuSignalsShort
         Else
-          anSig(i) = enuSignal.None
+          anSig(i) = enuSignals.enuSignalsNone
         End If
       End If
     Next i
@@ -373,69 +373,69 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
       ' Reversing stop: unless exits run as stop-market or market-on-open, an opposite signal on
       ' the exit bar that the entry settings allow flips the position on that same bar. Otherwise
       ' the position goes flat.
-      Case CType(enuSignal.StopSignal, Short)
+      Case CType(enuStops.enuStopReversing, Short)
         If nExitExecution <> CBlockStops.enumExitExecution.enuStopMarket And nExitExecution <> CBlockStops.enumExitExecution.enuMarketOnOpen Then
-          If bLong And anSig(nExitRec) = enuSignal.Short And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuShorts) Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal Or enuSignal.Short
+          If bLong And anSig(nExitRec) = enuSignals.enuSignalsShort And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuShorts) Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopReversing Or enuSignals.enuSignalsShort
             nState = enuSignalState.InShort
-          ElseIf (Not bLong) And anSig(nExitRec) = enuSignal.Long And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuLongs) Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal Or enuSignal.Long
+          ElseIf (Not bLong) And anSig(nExitRec) = enuSignals.enuSignalsLong And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuLongs) Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopReversing Or enuSignals.enuSignalsLong
             nState = enuSignalState.InLong
           Else
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopReversing
             nState = enuSignalState.None
           End If
         Else
-          anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal
+          anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopReversing
           nState = enuSignalState.None
         End If
 
       ' Repeated-signal stop: a same-direction signal on the exit bar that the entry settings
       ' allow re-enters in the same direction on that bar.
-      Case CType(enuSignal.StopSignal2, Short)
+      Case CType(enuStops.enuStopSystemDefined, Short)
         If nExitExecution <> enumExitExecution.enuStopMarket And nExitExecution <> enumExitExecution.enuMarketOnOpen Then
-          If bLong And anSig(nExitRec) = enuSignal.Long And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuLongs) Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal2 Or enuSignal.Long
+          If bLong And anSig(nExitRec) = enuSignals.enuSignalsLong And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuLongs) Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopSystemDefined Or enuSignals.enuSignalsLong
             nState = enuSignalState.InLong
-          ElseIf (Not bLong) And anSig(nExitRec) = enuSignal.Short And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuShorts) Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal2 Or enuSignal.Short
+          ElseIf (Not bLong) And anSig(nExitRec) = enuSignals.enuSignalsShort And (mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuBoth Or mtEntryExecution.mnEnterTrades = CBlockStops.enumEnterTrades.enuShorts) Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopSystemDefined Or enuSignals.enuSignalsShort
             nState = enuSignalState.InShort
           Else
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal2
+            anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopSystemDefined
             nState = enuSignalState.None
           End If
         Else
-          anSig(nExitRec) = anSig(nExitRec) Or enuSignal.StopSignal2
+          anSig(nExitRec) = anSig(nExitRec) Or enuStops.enuStopSystemDefined
           nState = enuSignalState.None
         End If
 
       ' ExitStopGenerated is added only when the exit bar has no NewBuy bit. This case never
       ' changes nState.
-      Case enuSignal.AllExit
+      Case enuSignals.enuSignalsExit
 
         Dim nExitState As Integer = 0
-        If (anSig(nExitRec) And enuSignal.NewBuy) = 0 Then
-          nExitState = enuSignal.ExitStopGenerated
+        If (anSig(nExitRec) And modSignals.SIG_ENTER) = 0 Then
+          nExitState = enuStops.enuStopGENERATED
         End If
 
         If bLong Then
-          If anSig(nExitRec) = enuSignal.Long Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.LongRepeating Or enuSignal.AllExit Or nExitState
-          ElseIf (anSig(nExitRec) And enuSignal.NewBuy) = 0 Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.AllExit Or nExitState
+          If anSig(nExitRec) = enuSignals.enuSignalsLong Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuSignals.enuSignalsReinforcingLong Or enuSignals.enuSignalsExit Or nExitState
+          ElseIf (anSig(nExitRec) And modSignals.SIG_ENTER) = 0 Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuSignals.enuSignalsExit Or nExitState
           Else
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.AllExit
+            anSig(nExitRec) = anSig(nExitRec) Or enuSignals.enuSignalsExit
           End If
           ' Always calculated on close
-          anSig(nExitRec) = anSig(nExitRec) And Not CType(enuSignal.Short, Integer)
+          anSig(nExitRec) = anSig(nExitRec) And Not CType(enuSignals.enuSignalsShort, Integer)
         Else
-          If anSig(nExitRec) = enuSignal.Short Then
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.ShortRepeating Or enuSignal.AllExit Or nExitState
+          If anSig(nExitRec) = enuSignals.enuSignalsShort Then
+            anSig(nExitRec) = anSig(nExitRec) Or enuSignals.enuSignalsReinforcingShort Or enuSignals.enuSignalsExit Or nExitState
           Else
-            anSig(nExitRec) = anSig(nExitRec) Or enuSignal.AllExit Or nExitState
+            anSig(nExitRec) = anSig(nExitRec) Or enuSignals.enuSignalsExit Or nExitState
           End If
           ' Always calculated on close
-          anSig(nExitRec) = anSig(nExitRec) And Not CType(enuSignal.Long, Integer)
+          anSig(nExitRec) = anSig(nExitRec) And Not CType(enuSignals.enuSignalsLong, Integer)
         End If
 
       ' Pure stops such as max bars in trade are OR'd in as they are and leave the position flat.
@@ -460,17 +460,17 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
     Dim nSignalState As Integer
 
     If (bLong) Then
-      nSignalState = enuSignal.Short
+      nSignalState = enuSignals.enuSignalsShort
     Else
-      nSignalState = enuSignal.Long
+      nSignalState = enuSignals.enuSignalsLong
     End If
 
     ' The scan starts at the entry bar itself. Only the price action bits are compared with the
     ' opposite direction.
     For nCurRec = nEntryRec To nExitBar
       ' Test for reversing signal on next bar
-      If (anSig(nCurRec) And enuSignal.PriceAction) = nSignalState Then
-        nSigExit = enuSignal.StopSignal
+      If (anSig(nCurRec) And (enuSignals.enuSignalsLong Or enuSignals.enuSignalsShort)) = nSignalState Then
+        nSigExit = enuStops.enuStopReversing
         nExitBar = nCurRec
         ' A level of 0 leaves the fill price to the execution rules instead of a stop level.
         fPrcExit = 0
@@ -489,16 +489,16 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
     Dim nSignalState As Integer
 
     If (bLong) Then
-      nSignalState = enuSignal.Long
+      nSignalState = enuSignals.enuSignalsLong
     Else
-      nSignalState = enuSignal.Short
+      nSignalState = enuSignals.enuSignalsShort
     End If
 
     ' The scan starts after the entry bar, so the entry signal itself never counts as a repeat.
     For nCurRec = nEntryRec + 1 To nExitBar
       ' Test for signal the same as entry signal
-      If (anSig(nCurRec) And enuSignal.PriceAction) = nSignalState Then
-        nSigExit = enuSignal.StopSignal2
+      If (anSig(nCurRec) And (enuSignals.enuSignalsLong Or enuSignals.enuSignalsShort)) = nSignalState Then
+        nSigExit = enuStops.enuStopSystemDefined
         nExitBar = nCurRec
         fPrcExit = 0
         Return True
@@ -516,16 +516,16 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
     Dim nSignalState As Integer
 
     If (bLong) Then
-      nSignalState = enuSignal.ExitLongGenerated
+      nSignalState = modSignals.SIG_ORDER_EXIT_LONG
     Else
-      nSignalState = enuSignal.ExitShortGenerated
+      nSignalState = modSignals.SIG_ORDER_EXIT_SHORT
     End If
 
     For nCurRec = nEntryRec + 1 To nExitBar
       ' Test for a generated exit signal
       If (anSig(nCurRec) And nSignalState) <> 0 Then
         ' Generated exits are closed at the close of the bar
-        nSigExit = enuSignal.GeneratedExit
+        nSigExit = enuStops.enuStopGENERATED
         nExitBar = nCurRec
         ' Generated exits fill at the bar's close.
         fPrcExit = oDP.Close(nExitBar)
@@ -566,7 +566,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
       If fLossLevel <= 0 Then
         ' With no level set, NextBarStop means no stop fired, so the exit bar's close is used. Any
         ' other signal leaves the level at 0.
-        If nSigExit = enuStops.NextBarStop Then
+        If nSigExit = enuStops.enuStopNBar Then
           tPSTD.fLossLevel = oDP.Close(nExitRec)
         Else
           tPSTD.fLossLevel = 0
@@ -580,7 +580,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
       tPSTD.sLossStop = sLossStop
 
       If fProfitLevel <= 0 Then
-        If nSigExit = enuStops.NextBarStop Then
+        If nSigExit = enuStops.enuStopNBar Then
           tPSTD.fProfitLevel = oDP.Close(nExitRec)
         Else
           tPSTD.fProfitLevel = 0
@@ -611,7 +611,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
 
       'Add pure stops
       If fLossLevel <= 0 Then
-        If nSigExit = enuStops.NextBarStop Then
+        If nSigExit = enuStops.enuStopNBar Then
           tPSTD.fLossLevel = oDP.Close(nExitRec)
         Else
           tPSTD.fLossLevel = 0
@@ -625,7 +625,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
       tPSTD.sLossStop = sLossStop
 
       If fProfitLevel <= 0 Then
-        If nSigExit = enuStops.NextBarStop Then
+        If nSigExit = enuStops.enuStopNBar Then
           tPSTD.fProfitLevel = oDP.Close(nExitRec)
         Else
           tPSTD.fProfitLevel = 0
@@ -677,7 +677,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
     nRec = nExitRec
 
     tStopExitInfo.nExitBar = nExitRec
-    nSigExit = enuStops.NextBarStop
+    nSigExit = enuStops.enuStopNBar
     ' Stops are told to exit at the close only for market-on-close-through-stop execution.
     bExitAtClose = (mtExitExecution.mnExecution = enumExitExecution.enuMarketOnCloseThruStop)
 
@@ -726,7 +726,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
             sLossStop = ""
           End If
         ElseIf tStopExitInfo.nExitBar = nRec Then
-          If nSigExit = enuStops.NextBarStop Then
+          If nSigExit = enuStops.enuStopNBar Then
             nSigExit = CType(tStopExitInfo.nSigExit, enuStops)
             If tStopExitInfo.fCurrentLossLevel > 0 Or (tStopExitInfo.fCurrentProfitLevel <= 0) Then
               fLossLevel = tStopExitInfo.fCurrentLossLevel

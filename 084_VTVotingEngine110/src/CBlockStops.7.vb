@@ -117,14 +117,14 @@ Partial Public Class CBlockStops
 
             Dim bOptimize As Boolean, bModelCached As Boolean
             Dim EntryStartRec As Integer, ExitStartRec As Integer, ReEntryStartRec As Integer, EndRec As Integer
-            Dim TradeDirection As enumTradeDirection
+            Dim TradeDirection As enuTradeTypes
 
             bOptimize = CStrategyBlockUtils.NeedToOptimize(tSettings, mdSettingsDate, tSettings.bForceFullOptimization)
             Call CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, EntryStartRec, ExitStartRec, ReEntryStartRec, EndRec)
 
             ' PrepareStops must run before ApplyStops, which then handles bars from nRec through
             ' the last bar.
-            bModelCached = PrepareStops(oDP, oSymbol, oResult, tSettings, bOptimize, enuNeuralNetworkPass.FOLFWD, _
+            bModelCached = PrepareStops(oDP, oSymbol, oResult, tSettings, bOptimize, enuNeuralNetworkPass.enuAnalyze, _
                                         anSig, anLongScore, anShortScore, 1, _
                                         EntryStartRec, ExitStartRec, ReEntryStartRec, EndRec, False)
 
@@ -643,7 +643,7 @@ Partial Public Class CBlockStops
         ' The new column is NOT NULL, and every existing row is then set to Auto.
         sSQL = "ALTER TABLE [" & sTable & "] ADD [EntryCalcOption] INT NOT NULL"
         oConn.ExecuteNonQuery(sSQL)
-        sSQL = "Update [" & sTable & "] Set [EntryCalcOption] = " & CType(enuStopEntryCalcOption.Auto, String)
+        sSQL = "Update [" & sTable & "] Set [EntryCalcOption] = " & CType(INSStops.enuEntryCalcOptions.enuHighLow, String)
         oConn.ExecuteNonQuery(sSQL)
     End Sub
 

@@ -5,7 +5,7 @@ Imports VelnoMex
 Imports VTVBA110
 Imports System.Runtime.InteropServices
 Imports dao
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.Serialization
 Imports System.Security.Permissions
 
@@ -443,15 +443,15 @@ Imports System.Security.Permissions
         Try
             ' These names are the keys SetParameters reads back, so a rename must be made in
             ' both places.
-            colList.Add("RateSystemsBy", enuFieldType.enuListFields)
-            colList.Add("MinHitRate", enuFieldType.enuSingle)
-            colList.Add("MinAPR", enuFieldType.enuSingle)
-            colList.Add("MinSignals", enuFieldType.enuSingle)
-            colList.Add("MaxActiveSystem", enuFieldType.enuSingle)
-            colList.Add("EnableMinHitRate", enuFieldType.enuBoolean)
-            colList.Add("EnableMinAPR", enuFieldType.enuBoolean)
-            colList.Add("EnableMinSignals", enuFieldType.enuBoolean)
-            colList.Add("EnableMaxActiveSystem", enuFieldType.enuBoolean)
+            colList.Add("RateSystemsBy", enuFieldType.enuFieldTypeLong)
+            colList.Add("MinHitRate", enuFieldType.enuFieldTypeSingle)
+            colList.Add("MinAPR", enuFieldType.enuFieldTypeSingle)
+            colList.Add("MinSignals", enuFieldType.enuFieldTypeSingle)
+            colList.Add("MaxActiveSystem", enuFieldType.enuFieldTypeSingle)
+            colList.Add("EnableMinHitRate", enuFieldType.enuFieldTypeBoolean)
+            colList.Add("EnableMinAPR", enuFieldType.enuFieldTypeBoolean)
+            colList.Add("EnableMinSignals", enuFieldType.enuFieldTypeBoolean)
+            colList.Add("EnableMaxActiveSystem", enuFieldType.enuFieldTypeBoolean)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

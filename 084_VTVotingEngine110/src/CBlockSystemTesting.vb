@@ -1,6 +1,6 @@
 Imports System
 Imports Microsoft.VisualBasic
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Math
 Imports System.Collections.Generic
 Imports System.Linq
@@ -637,7 +637,7 @@ Imports ZenveLor.modMain
             Dim colSystemList As SortedList
             Dim sName As String, sSystem As String
 
-            colList.Add("SignalDirection", enuFieldType.Integer)
+            colList.Add("SignalDirection", enuFieldType.enuFieldTypeLong)
 
             'Add all param
             For lRow = 0 To mdtSystems.Rows.Count - 1
@@ -648,18 +648,18 @@ Imports ZenveLor.modMain
                 If gcolAllSystems.Contains(sSystem) Then
 
                     colSystemList = New SortedList
-                    colSystemList.Add("Enabled", enuFieldType.Boolean)
-                    colSystemList.Add("Force", enuFieldType.Boolean)
-                    colSystemList.Add("Optimize", enuFieldType.Boolean)
+                    colSystemList.Add("Enabled", enuFieldType.enuFieldTypeBoolean)
+                    colSystemList.Add("Force", enuFieldType.enuFieldTypeBoolean)
+                    colSystemList.Add("Optimize", enuFieldType.enuFieldTypeBoolean)
                     oSystemRows = mdtSystems.Rows(lRow).GetChildRows("Systems")
                     For lParam = 0 To oSystemRows.Length - 1
 
                         colParamList = New SortedList
-                        colParamList.Add("DefaultValue", enuFieldType.Single)
-                        colParamList.Add("MinValue", enuFieldType.Single)
-                        colParamList.Add("MaxValue", enuFieldType.Single)
-                        colParamList.Add("Increment", enuFieldType.Single)
-                        colParamList.Add("Optimize", enuFieldType.Boolean)
+                        colParamList.Add("DefaultValue", enuFieldType.enuFieldTypeSingle)
+                        colParamList.Add("MinValue", enuFieldType.enuFieldTypeSingle)
+                        colParamList.Add("MaxValue", enuFieldType.enuFieldTypeSingle)
+                        colParamList.Add("Increment", enuFieldType.enuFieldTypeSingle)
+                        colParamList.Add("Optimize", enuFieldType.enuFieldTypeBoolean)
 
                         colSystemList.Add(CStr(oSystemRows(lParam).Item("ParameterName")), colParamList)
 
@@ -819,7 +819,7 @@ Imports ZenveLor.modMain
 
             tSysInfo = Nothing
 
-            If oPlot.PlotType <> enuPlotType.ctPlotPrice Then Exit Sub
+            If oPlot.PlotType <> enuPlotType.enuPlotTypeSystem Then Exit Sub
 
             ' A block bound to a symbol plots nothing for other symbols.
             If (msSymbol.Length > 0 And oDP.Symbol <> msSymbol) Then Exit Sub
@@ -877,7 +877,7 @@ Imports ZenveLor.modMain
             ' anParam must have at least NumParameters entries. afDefParam is sized to
             ' NumParameters in InitSystems.
             For nParam = 0 To oSystem.NumParameters - 1
-                If oSystem.ParameterType(nParam) <> enuParamType.ctParameterConstant Then
+                If oSystem.ParameterType(nParam) <> enuParamType.enuParamTypeString Then
                     oSystem.ParameterValue(nParam) = anParam(nParam)
                 End If
             Next nParam
@@ -895,7 +895,7 @@ Imports ZenveLor.modMain
                 oSystem.CreatePlot(oDP, oSignals2, goIndiLib, oPlot)
                 oPlot.PlotPriceSignals(oSignals2)
             Else
-                oDP = oDP.GetDP(enuDPConfirmation.ctNoConfirmation, nPeriodicity, nCompression)
+                oDP = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, nPeriodicity, nCompression)
 
                 If oDP Is Nothing Then Exit Sub
 
@@ -906,7 +906,7 @@ Imports ZenveLor.modMain
                     For nParam = 0 To oSignals2.NumberOfSignals - 1
                         oSignals3.AddSignalToPlot(CType(oSignals2.ArrSignals.GetValue(nParam), enuSignals), _
                                                   CInt(oSignals2.ArrRecordNumbers.GetValue(nParam)), _
-                                                  0, enuPCDChartZone.ctPrimaryChartZone)
+                                                  0, enuPCDChartZone.enuChartZonePricePlot)
                     Next nParam
                     oPlot.PlotPriceSignals(oSignals3)
                 End If
@@ -1119,7 +1119,7 @@ Imports ZenveLor.modMain
                     oSys = CType(gcolAllSystemObjects.Item(sID), CSystemBase)
                     If oSys.Compiled Then
                         For nParam = 0 To oSys.NumParameters - 1
-                            If Not oSys.ParameterType(nParam) = enuParamType.ctParameterConstant And Not oSys.ParameterType(nParam) = enuParamType.ctParameterTimeframe Then
+                            If Not oSys.ParameterType(nParam) = enuParamType.enuParamTypeString And Not oSys.ParameterType(nParam) = enuParamType.enuParamTypePeriod Then
                                 ' Same index rule as InitSystems: child row nParam is parameter
                                 ' nParam, because the rows are loaded ordered by Parameter.
                                 oRowChild = oRow.GetChildRows("Systems")(nParam)
@@ -1158,7 +1158,7 @@ Imports ZenveLor.modMain
 
 #If TARGET <> "SFX" Then
             ctlOptimizationMetrics.LoadSettings(oIni, moStops, moStopNBar, moStopNPP, True, mbReversingSignals, True, _
-                                                mnOptimizeBy, enuCalculationType.ctOptimizeProfit)
+                                                mnOptimizeBy, enuCalculationType.enuCalculationTypeNetProfit)
 #End If
 
             .msSymbol = oIni.LoadData("General", "Symbol", "")
@@ -1362,7 +1362,7 @@ Imports ZenveLor.modMain
                 'parameters
                 For nParam = 0 To oSys.NumParameters - 1
                     ' Constant parameters keep the value the system already holds.
-                    If oSys.ParameterType(nParam) <> enuParamType.ctParameterConstant Then
+                    If oSys.ParameterType(nParam) <> enuParamType.enuParamTypeString Then
                         oSys.ParameterValue(nParam) = asParam(nParam)
                     End If
                 Next nParam
@@ -1414,7 +1414,7 @@ Imports ZenveLor.modMain
                 ' shown, while 15, 25 and the like are skipped.
                 If lProgress Mod 10 = 0 Or lProgress > lProgressNow Then
 
-                    If (tSettings.nPass <> enuNeuralNetworkPass.ctNNPassNone) Then
+                    If (tSettings.nPass <> enuNeuralNetworkPass.enuAnalyze) Then
                         goProcess.ProcessMajor = String.Format("{0}: Collecting Samples...", oDP.Symbol)
                     ElseIf tSettings.bFloatingBacktest And tSettings.bDynamicBacktest Then
                         goProcess.ProcessMajor = String.Format("{0}: {1} - Optimizing {2} {3} {4} ({5})%...", oDP.Symbol, _
@@ -1505,7 +1505,7 @@ Imports ZenveLor.modMain
         oSignals = New CSignals
         tSysInfo = CType(oListArgs.Item("SystemInfo"), TypeSystemInfo)
         For nParam = 0 To tSysInfo.oSystem.NumParameters - 1
-            If tSysInfo.oSystem.ParameterType(nParam) <> enuParamType.ctParameterConstant Then
+            If tSysInfo.oSystem.ParameterType(nParam) <> enuParamType.enuParamTypeString Then
                 tSysInfo.oSystem.ParameterValue(nParam) = afParams(nParam)
             End If
         Next nParam
@@ -1806,7 +1806,7 @@ Imports ZenveLor.modMain
             ' rows are never read.
             If oSys.Compiled Then
                 For nParam = 0 To nNumParam - 1
-                    If oSys.ParameterType(nParam) <> enuParamType.ctParameterConstant And oSys.ParameterType(nParam) <> enuParamType.ctParameterTimeframe Then
+                    If oSys.ParameterType(nParam) <> enuParamType.enuParamTypeString And oSys.ParameterType(nParam) <> enuParamType.enuParamTypePeriod Then
                         ' Child rows come back in the order LoadSystemsData read them, by Name and
                         ' then Parameter, and AddSystemParameters numbers Parameter from 0. So
                         ' index nParam picks the row for parameter nParam. Constant and timeframe
@@ -1894,7 +1894,7 @@ Imports ZenveLor.modMain
         Get
             Dim sPrivateBag As String = String.Empty
             Try
-                Return enumNotifyPriority.HighPriority
+                Return enumNotifyPriority.enuHighest2
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPrivateBag)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
@@ -1908,7 +1908,7 @@ Imports ZenveLor.modMain
         Try
             ' Only vote scripts matter. msStrategyPath is Nothing until LoadSettings has run once.
             ' The reload uses the path overload, which opens its own connection.
-            If nType <> enumVBAScriptType.ctVoteScriptType Then Exit Sub
+            If nType <> enumVBAScriptType.enuBoolFunc Then Exit Sub
             If msStrategyPath Is Nothing Then Exit Sub
 
             Me.LoadSettings(msStrategyPath, "", "", msStrategyPassWord)
@@ -1929,7 +1929,7 @@ Imports ZenveLor.modMain
 
             ' One vote script among the changes is enough for a single reload.
             For nNow = 0 To anType.Length - 1
-                If CInt(anType.GetValue(nNow)) = enumVBAScriptType.ctVoteScriptType Then
+                If CInt(anType.GetValue(nNow)) = enumVBAScriptType.enuBoolFunc Then
                     bRefresh = True
                     Exit For
                 End If

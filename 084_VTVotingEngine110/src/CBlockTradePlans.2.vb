@@ -28,7 +28,7 @@ Partial Public Class CBlockTradePlans
             Dim oStop As IZalviRo
 
             oPlan = moTradePlanMgr.CloneTradePlan(moBaseTemplate.ShortPlan)
-            oPlan.SetPlanDirection((ZenveLor.IOrder.enuOrderAction.LONG))
+            oPlan.SetPlanDirection((ZenveLor.IOrder.enuOrderAction.enuBuy))
 
             ' When the template copies the long plan to the short side, a single "Both" entry is
             ' listed and the loop ends after the first pass.
@@ -64,7 +64,7 @@ Partial Public Class CBlockTradePlans
                     colStep.Add("Step " & iStep + 1, colCondition)
 
                     oStep = oPlan.Steps(iStep)
-                    colCondition.Add("QuantityPercent", enuParamType.NUMBER)
+                    colCondition.Add("QuantityPercent", enuParamType.enuParamTypeFloat)
 
                     'Step = condition parameters.
                     For iCondition = 0 To oStep.Conditions.Count - 1
@@ -79,11 +79,11 @@ Partial Public Class CBlockTradePlans
                             colStop = New SortedList(New CaseInsensitiveComparer)
                             colOrder.Add("Order " & iOrder + 1, colStop)
 
-                            colStop.Add("QuantityPercent", enuParamType.NUMBER)
-                            colStop.Add("StopLevel", enuParamType.NUMBER)
-                            colStop.Add("LimitLevel", enuParamType.NUMBER)
-                            colStop.Add("TimeLimit", enuParamType.INTEGER)
-                            colStop.Add("ATRPeriods", enuParamType.INTEGER)
+                            colStop.Add("QuantityPercent", enuParamType.enuParamTypeFloat)
+                            colStop.Add("StopLevel", enuParamType.enuParamTypeFloat)
+                            colStop.Add("LimitLevel", enuParamType.enuParamTypeFloat)
+                            colStop.Add("TimeLimit", enuParamType.enuParamTypeInteger)
+                            colStop.Add("ATRPeriods", enuParamType.enuParamTypeInteger)
                         Next
 
                         'Condition = stop parameters.
@@ -95,8 +95,8 @@ Partial Public Class CBlockTradePlans
                             colOrder.Add(oCondition.Stop.Name, colStop)
 
                             oStop = oCondition.Stop
-                            colStop.Add("UseClosePrice", enuParamType.BOOL)
-                            colStop.Add("Unit", enuParamType.INTEGER)
+                            colStop.Add("UseClosePrice", enuParamType.enuParamTypeBoolean)
+                            colStop.Add("Unit", enuParamType.enuParamTypeInteger)
                             For iStop = 0 To oStop.NumParameters - 1
                                 ' Parameter names come from the stop itself, so one named
                                 ' "UseClosePrice" or "Unit" would collide with the keys just
@@ -356,27 +356,27 @@ Partial Public Class CBlockTradePlans
             End If
 
             'If target = option chain then load the option data.
-            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OPTION_CHAIN AndAlso oMyOTDP.OptionData Is Nothing Then
+            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oMyOTDP.OptionData Is Nothing Then
                 ' Option data is loaded only when it is missing, so repeated runs on the same data
                 ' reuse it.
-                oMyOTDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oMyOTDP.Symbol, oMyOTDP.Country, oMyOTDP.Exchange, enuSymbolType.OPTIONS)
+                oMyOTDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oMyOTDP.Symbol, oMyOTDP.Country, oMyOTDP.Exchange, enuSymbolType.enuSymbolTypeOption)
             End If
 
             'If the template target is option chain but the option data could not be loaded, exit.
-            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OPTION_CHAIN AndAlso oDP.SupportsOptions = False Then
+            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oDP.SupportsOptions = False Then
                 oSignals.SetVoteLine(oMyPeriod.Periodicity, oMyPeriod.Compression, oDP.NumRec, 0, Nothing, Nothing, Nothing, Nothing)
                 oSignals.SetOrders(oMyPeriod.Periodicity, oMyPeriod.Compression, 0, oMyOrders)
                 Exit Sub
             End If
             'If the template target is option price and the contract is not an equity option, then exit.
-            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OPTION_PRICE AndAlso oDP.SymbolType <> enuSymbolType.SYMBOL_OPTIONS AndAlso oDP.SymbolType <> enuSymbolType.SYMBOL_FUTOPTIONS Then
+            If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oDP.SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso oDP.SymbolType <> enuSymbolType.enuSymbolTypeFutureOption Then
                 oSignals.SetVoteLine(oMyPeriod.Periodicity, oMyPeriod.Compression, oDP.NumRec, 0, Nothing, Nothing, Nothing, Nothing)
                 oSignals.SetOrders(oMyPeriod.Periodicity, oMyPeriod.Compression, 0, oMyOrders)
                 Exit Sub
             End If
 
-            If oDP.SymbolType = enuSymbolType.SYMBOL_OPTIONS OrElse oDP.SymbolType = enuSymbolType.SYMBOL_FUTOPTIONS Then
-                If oDP.IsPairTrader AndAlso moTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.OPTION_PRICE Then
+            If oDP.SymbolType = enuSymbolType.enuSymbolTypeOption OrElse oDP.SymbolType = enuSymbolType.enuSymbolTypeFutureOption Then
+                If oDP.IsPairTrader AndAlso moTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                     oSignals.SetVoteLine(oMyPeriod.Periodicity, oMyPeriod.Compression, oDP.NumRec, 0, Nothing, Nothing, Nothing, Nothing)
                     oSignals.SetOrders(oMyPeriod.Periodicity, oMyPeriod.Compression, 0, oMyOrders)
                     Exit Sub
@@ -388,8 +388,8 @@ Partial Public Class CBlockTradePlans
             ' option and future-option symbols are analyzed only when they are pair-traded under
             ' an OPTION_PRICE template. An OPTION_PRICE template is likewise used only on such
             ' symbols. Every other pairing exits with a zero vote line and no orders.
-            If oDP.SymbolType = enuSymbolType.SYMBOL_OPTIONS OrElse oDP.SymbolType = enuSymbolType.SYMBOL_FUTOPTIONS Then
-                If oDP.IsPairTrader = False AndAlso moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OPTION_PRICE Then
+            If oDP.SymbolType = enuSymbolType.enuSymbolTypeOption OrElse oDP.SymbolType = enuSymbolType.enuSymbolTypeFutureOption Then
+                If oDP.IsPairTrader = False AndAlso moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                     oSignals.SetVoteLine(oMyPeriod.Periodicity, oMyPeriod.Compression, oDP.NumRec, 0, Nothing, Nothing, Nothing, Nothing)
                     oSignals.SetOrders(oMyPeriod.Periodicity, oMyPeriod.Compression, 0, oMyOrders)
                     Exit Sub

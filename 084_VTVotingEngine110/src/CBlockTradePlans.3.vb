@@ -3,7 +3,6 @@ Imports VTStops110
 Imports VelnoMex
 Imports VTGeneticAlgorithmSolver110
 Imports VTNeuralNetworkSolver110
-Imports dao = Microsoft.Office.Interop.Access.Dao
 Imports VTLanguage110
 Imports VTGraphs110
 Imports System.IO
@@ -41,7 +40,7 @@ Partial Public Class CBlockTradePlans
 
             ' Nothing is drawn until a template has been found for the block.
             If mbTemplateValid = False Then Exit Sub
-            If oPlot.PlotType <> enuPlotType.Zigzag Then Exit Sub     ' Calling the Plot function with a non Zigzag Plot Type - Should be exactly 4
+            If oPlot.PlotType <> enuPlotType.enuPlotTypeStops Then Exit Sub     ' Calling the Plot function with a non Zigzag Plot Type - Should be exactly 4
 
             sStrategyName = Path.GetFileNameWithoutExtension(msStrategyPath)
 
@@ -60,7 +59,7 @@ Partial Public Class CBlockTradePlans
             End If
             If oChildSignals Is Nothing Then Exit Sub
 
-            oVoteLine = CType(oChildSignals, CVoteLineBase)
+            oVoteLine = CType(oChildSignals, CVotingSignals)
 
             nNumLongSig = oVoteLine.VotedSignals(nPeriodicity, nCompression, anLongSigRec, anShortSigRec, anLongScore, anShortScore)
             oVoteLine.GetOrders(nPeriodicity, nCompression, oStrategyOrder)
@@ -87,7 +86,7 @@ Partial Public Class CBlockTradePlans
 
                     ' Create a new plan based on the template - IMPORTANT base on the template, not the base plan so 0 does not get multipled
                     ' Create a new trade plan here for the long
-                    If oPosition.oBasePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.OptionTemplate AndAlso oPosition.oBasePlan.OptionSearchSettings.SearchOptionSpace = True Then
+                    If oPosition.oBasePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oPosition.oBasePlan.OptionSearchSettings.SearchOptionSpace = True Then
 
                         ' The option search builds its plan from the base template. Every other
                         ' case reuses the plan objects held by moTemplate.
@@ -105,7 +104,7 @@ Partial Public Class CBlockTradePlans
 
                     End If
 
-                    If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.FuturesSpread Then
+                    If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
                         moTradePlanMgr.CreateSpreadPlan(oPosition.oTradePlan, False)
                         oPosition.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oPosition.nStartRec))
                     End If
@@ -377,7 +376,7 @@ Partial Public Class CBlockTradePlans
         ReDim afShortRiskReward(nNumSig - 1)
 
         ' Check the start and end dates if they are using a template
-        If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OptionTemplate Then
+        If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
             For nRec = nBeg To nEnd
                 If oDP.Date(nRec) >= oDP.OptionData.HistoryStartDate Then
                     Exit For
@@ -394,7 +393,7 @@ Partial Public Class CBlockTradePlans
 
             Dim oDailyDP As CNSDPBase
 
-            oDailyDP = oDP.GetDP(enuDPConfirmation.enuDPNoConfirm, oDP.Period.BasePeriodicity, oDP.Period.BaseCompression)
+            oDailyDP = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oDP.Period.BasePeriodicity, oDP.Period.BaseCompression)
 
             If oDailyDP IsNot Nothing Then
                 If oDailyDP.NumRec > 0 Then

@@ -26,7 +26,6 @@ Partial Public Class CBlockTradePlans
     ''' <summary>
     ''' A leg holding this quantity or less counts as flat when the data ends.
     ''' </summary>
-    Const MIN_QUANTITY As Single = 0.000001F
 
 #End Region
 
@@ -101,7 +100,7 @@ Partial Public Class CBlockTradePlans
         ' on the base plan, otherwise it doesn't know about the NumDaysFromExpiration (it gets 
         ' recalculated at each step and gives the wrong expiration)
         '
-        If oData.oBasePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Option AndAlso _
+        If oData.oBasePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso _
            oData.oBasePlan.OptionSearchSettings.SearchOptionSpace Then
             oData.oTradePlan = moTradePlanMgr.FindOptionPlan(moBaseTemplate, oOTDP, nStartRec, bLong, 100.0F, False, False)
         ElseIf bLong Then
@@ -117,7 +116,7 @@ Partial Public Class CBlockTradePlans
         Else
 
             ' Apply ratio weights second component if its a spread
-            If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.Spread Then
+            If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
                 moTradePlanMgr.CreateSpreadPlan(oData.oTradePlan, False)
                 ' The spread ratio uses the second pair weight at the entry bar.
                 oData.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(nStartRec))
@@ -445,7 +444,7 @@ Partial Public Class CBlockTradePlans
                                         .OrderFilled = False
                                         .SubmittedPrice = 0.0R
                                         .ExecutedPrice = 0.0R
-                                        .OrderEvent = IOrder.enuOrderEvent.None
+                                        .OrderEvent = IOrder.enuOrderEvent.enuOrderNotSubmitted
                                         .Quantity = 0
                                         .OrderNumber = ""
                                         .OrderToken = ""
@@ -454,14 +453,14 @@ Partial Public Class CBlockTradePlans
                                         ' Offsets are cleared only for market-on-close and
                                         ' virtual-dependent orders; other orders keep their
                                         ' configured offsets between signals.
-                                        If .OrderType = IOrder.enuOrderType.MarketOnClose OrElse COrderUtils.IsVirtualDependent(oOrder) Then
+                                        If .OrderType = IOrder.enuOrderType.enuMarketClose OrElse COrderUtils.IsVirtualDependent(oOrder) Then
                                             .StopOffset = 0.0R
                                             .LimitOffset = 0.0R
                                         End If
                                         .StopTriggered = False
 
                                         'Special condition - we reset the option contract every time - so it doesn't get forwarded
-                                        If .OrderClass = IOrder.enuOrderClass.Option OrElse .OrderClass = IOrder.enuOrderClass.Spread Then
+                                        If .OrderClass = IOrder.enuOrderClass.enuCall OrElse .OrderClass = IOrder.enuOrderClass.enuSpread Then
                                             'The bCondition may have reassigned the option between now and the submitted order signal
                                             Dim oBaseOrder As ITradePlanOrder = oBasePlan.Steps(nStep).Conditions(nCond).Orders()(nOrder)
                                             ' The contract is dropped so the next signal selects
@@ -579,7 +578,7 @@ Partial Public Class CBlockTradePlans
                     ' for time based use the confirmed Close, for others use the forming price for those charts which do not 'tick like'
                     If Not oData.oDP.Period.TimeBased Then
                         Dim oConfirmedDP As CNSDPBase
-                        oConfirmedDP = oData.oDP.GetDP(enuDPConfirmation.Confirmed, oData.oDP.Period.BasePeriodicity, oData.oDP.Period.BaseCompression)
+                        oConfirmedDP = oData.oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oData.oDP.Period.BasePeriodicity, oData.oDP.Period.BaseCompression)
                         If oConfirmedDP Is Nothing Then Exit Sub
                         oData.oStrategyOrder.fExitValue = oConfirmedDP.Close(oConfirmedDP.NumRec - 1)
                     Else
@@ -675,7 +674,7 @@ Partial Public Class CBlockTradePlans
         If Not oPosition.oSymbolX Is Nothing Then
             Dim oOptionData As IOptionContract = colOptionData.Item(oPosition.nLegID)
             Return oOptionData.HistClose(oDP, nRec)
-        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.Symbol Then
+        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.enuStockFuture Then
             If Not oDP.Period.TimeBased Then
                 Dim oOTDP As COTDPBase = CType(oDP, COTDPBase)
                 'Map the last of the day to the lower frequency data
@@ -688,7 +687,7 @@ Partial Public Class CBlockTradePlans
                 Dim dDate As Date = oDP.CloseDate(nNewRec)
                 Dim oConfirmedDP As CNSDPBase
 
-                oConfirmedDP = oDP.GetDP(enuDPConfirmation.Confirmed, oDP.Period.BasePeriodicity, oDP.Period.BaseCompression)
+                oConfirmedDP = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oDP.Period.BasePeriodicity, oDP.Period.BaseCompression)
                 If oConfirmedDP Is Nothing Then Exit Function
 
                 ' The last record of the data maps to the last confirmed record; other records are
@@ -704,10 +703,10 @@ Partial Public Class CBlockTradePlans
             Else
                 Return oDP.Close(nRec)
             End If
-        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.Pair Then
-            Return oDP.PairPrice1(enuPrice.Close, oDP.Date(nRec))
-        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.PairB Then
-            Return oDP.PairPrice2(enuPrice.Close, oDP.Date(nRec))
+        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.enuSpreadA Then
+            Return oDP.PairPrice1(enuPrice.enuClose, oDP.Date(nRec))
+        ElseIf oPosition.nOrderClass = IOrder.enuOrderClass.enuSpreadB Then
+            Return oDP.PairPrice2(enuPrice.enuClose, oDP.Date(nRec))
         End If
 
     End Function
@@ -831,19 +830,19 @@ Partial Public Class CBlockTradePlans
         If Not oData.oCurrentCondition Is Nothing Then
 
             'Take care of closing out the order so that it re-enters (clearing any mark defined in the trade plan
-            If oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.ConditionOrder AndAlso _
-               oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.Stop Then
+            If oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder AndAlso _
+               oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                 ' A stop condition met before any plan order exists drops the final exit code.
                 If oData.oStrategyOrder.aoOrderTradePlan Is Nothing OrElse oData.oStrategyOrder.aoOrderTradePlan.Length <= 0 Then
                     oData.nFinalExitCode = 0
                 End If
             End If
 
-            If oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.ConditionOrder OrElse _
-            oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.Step Then
-                If oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.Stop Then
+            If oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder OrElse _
+            oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                If oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                     oData.sCondition = CType(oData.oCurrentCondition.Stop, CPlottableBase).ShortName
-                ElseIf oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.VBA Then
+                ElseIf oData.oCurrentCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA Then
                     oData.sCondition = "VBA"
                 End If
             End If
@@ -861,7 +860,7 @@ Partial Public Class CBlockTradePlans
                 If oData.nNextStep = 0 And oData.oStrategyOrder.sSource Is Nothing Then
                     oData.oStrategyOrder.nEntryRec = oData.nRec
                     oData.bCancelledEntry = True
-                ElseIf oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.Step Then
+                ElseIf oData.oCurrentCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                     ' A step condition moves on to its executed bar, and as the last step it also
                     ' sets the exit bar.
                     oData.nRec = oData.nVirtualExecutedRec

@@ -11,7 +11,7 @@ Imports VTIndicators110
 Imports VTLanguage110
 Imports VTVotingEngineResource110
 
-Imports System.Data.OleDb
+Imports OleDb
 Imports VTConsensusMatrixSolver110
 Imports VTDataStoreAPI110
 Imports VTEditor110
@@ -56,7 +56,7 @@ Partial Public Class CBlockTradePlans
 
             'Now do entry stops
             nOrderColor = oDisplaySettings.LineColor("ChartOptions", "ColorTPMarkersStrategies", Color.White.ToArgb())
-            eSignal = If(.oTradePlan.LongSide, enuSignals.LongStop, enuSignals.ShortStop)
+            eSignal = If(.oTradePlan.LongSide, enuSignals.enuSignalsPendingLong, enuSignals.enuSignalsPendingShort)
             ' This picks the marker record. Example with nRec=10 and nEnd=15: nPlotEndRec=12
             ' plots at 12, while nPlotEndRec=20 plots at 15. If nRec is 18, the marker goes at
             ' 18.
@@ -72,7 +72,7 @@ Partial Public Class CBlockTradePlans
 
             'no ending marker if the last bar on the chart matches
             If nSignalRec <> oData.oDP.NumRec - 1 OrElse nSignalRec = oData.nRec Then
-                oSystemPlot.PlotPriceVerticalMarker(nSignalRec, oData.oDP.High(nSignalRec), oData.oDP.Low(nSignalRec), ColorTranslator.ToOle(Color.FromArgb(nOrderColor)), enuLineStyle.Solid, 1)
+                oSystemPlot.PlotPriceVerticalMarker(nSignalRec, oData.oDP.High(nSignalRec), oData.oDP.Low(nSignalRec), ColorTranslator.ToOle(Color.FromArgb(nOrderColor)), enuLineStyle.enuLineStyleSolid, 1)
             End If
 
             For Each oCondition In .oCurrentStep.Conditions
@@ -85,7 +85,7 @@ Partial Public Class CBlockTradePlans
                         If oCondition.Stop.PositionBased = True Then
                             'position based stop
                             oSignals.AddSignal(eSignal, oData.fEntryValue, nEnd, oData.aoPositions)
-                            oSignals.AddSignal(enuSignals.ExitInd, oData.nPlotEndRec)
+                            oSignals.AddSignal(enuSignals.enuSignalsExit, oData.nPlotEndRec)
                         Else
                             'price based stop
                             Dim fEntryPrice As Single
@@ -104,7 +104,7 @@ Partial Public Class CBlockTradePlans
                             End If
 
                             oSignals.AddSignal(eSignal, fEntryPrice, nEnd)
-                            oSignals.AddSignal(enuSignals.ExitInd, oData.nPlotEndRec)
+                            oSignals.AddSignal(enuSignals.enuSignalsExit, oData.nPlotEndRec)
                         End If
 
                         'plot
@@ -218,9 +218,9 @@ Partial Public Class CBlockTradePlans
             ' The two position lines default to solid and the cushion and zone lines default
             ' to dashed; display settings can override any of them.
             If nIndex <= 1 Then
-                nCurrentStyle = (enuLineStyle.Solid)
+                nCurrentStyle = (enuLineStyle.enuLineStyleSolid)
             Else
-                nCurrentStyle = (enuLineStyle.Dash)
+                nCurrentStyle = (enuLineStyle.enuLineStyleDash)
             End If
             atFulcrumInfo(nIndex).nStyle = oDisplaySettings.LineStyle("Fulcrum_" & atFulcrumInfo(nIndex).sName, "Style", nCurrentStyle)
         Next
@@ -257,14 +257,14 @@ Partial Public Class CBlockTradePlans
                     ' The long level is dropped when there is no long fulcrum entry, when the
                     ' plan enters short only, or when signal direction is respected and the
                     ' order is short.
-                    If bHasLongFulcrumEntry = False OrElse nEntryType = ITradePlan.enuEntryType.Short OrElse CBool(IIf(oFulcrum.RespectSignalDirection = True, .bLong = True, True)) = False Then
+                    If bHasLongFulcrumEntry = False OrElse nEntryType = ITradePlan.enuEntryType.enuShorts OrElse CBool(IIf(oFulcrum.RespectSignalDirection = True, .bLong = True, True)) = False Then
                         bUseHigh = False
                     Else
                         bUseHigh = True
                     End If
 
                     ' This is the same rule for the short level, with the sides swapped.
-                    If bHasShortFulcrumEntry = False OrElse nEntryType = ITradePlan.enuEntryType.Long OrElse CBool(IIf(oFulcrum.RespectSignalDirection = True, .bLong = False, True)) = False Then
+                    If bHasShortFulcrumEntry = False OrElse nEntryType = ITradePlan.enuEntryType.enuLongs OrElse CBool(IIf(oFulcrum.RespectSignalDirection = True, .bLong = False, True)) = False Then
                         bUseLow = False
                     Else
                         bUseLow = True
@@ -333,10 +333,10 @@ Partial Public Class CBlockTradePlans
             With oOrder
                 ' Only option and combo orders get a contract; for any other class the
                 ' function returns Nothing.
-                If .OrderClass = enuOrderClass.OptionTrade OrElse .OrderClass = enuOrderClass.ComboTrade Then
+                If .OrderClass = IOrder.enuOrderClass.enuCall OrElse .OrderClass = IOrder.enuOrderClass.enuSpread Then
                     'Create an option contract if needed
                     CreateOptionContractInOrder = oDp.OptionData.GetContractsByInTheMoney(.OptionOffsetAmount, .OptionITM, .OptionOffset, .OptionRoll, .OptionExpiration, _
-                                                                                        CBool(IIf(.OrderClass = enuOrderClass.ComboTrade, True, False)), _
+                                                                                        CBool(IIf(.OrderClass = IOrder.enuOrderClass.enuSpread, True, False)), _
                                                                                         oDp.Close(nRec), oDp.Date(nRec), oDp.Symbol, False, False)
                 End If
             End With
@@ -355,10 +355,10 @@ Partial Public Class CBlockTradePlans
         Const EXIT_SIGNAL As Integer = &H100000
 
         ' A long entry needs entry type Long or Both, and a short entry needs Short or Both.
-        IsValidEntry = (bLong = True AndAlso (nEntryType = ITradePlan.enuEntryType.Both _
-                            Or nEntryType = ITradePlan.enuEntryType.Long)) _
-                        Or (bLong = False AndAlso (nEntryType = ITradePlan.enuEntryType.Both _
-                            Or nEntryType = ITradePlan.enuEntryType.Short))
+        IsValidEntry = (bLong = True AndAlso (nEntryType = ITradePlan.enuEntryType.enuBoth _
+                            Or nEntryType = ITradePlan.enuEntryType.enuLongs)) _
+                        Or (bLong = False AndAlso (nEntryType = ITradePlan.enuEntryType.enuBoth _
+                            Or nEntryType = ITradePlan.enuEntryType.enuShorts))
         ' Once the side test has passed, a signal with any bit of EXIT_PREP_SIGNALS set is
         ' still rejected unless EXIT_SIGNAL is also set. For example, &H10000 is rejected and
         ' &H110000 is not.
@@ -377,7 +377,7 @@ Partial Public Class CBlockTradePlans
 
 
         ' An exit template always reports an exposure of 1.
-        If oPlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Exit Then
+        If oPlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
             Return 1
         End If
 
@@ -549,7 +549,7 @@ Partial Public Class CBlockTradePlans
         If oTradePlan IsNot Nothing Then
             For Each oStep In oTradePlan.Steps
                 For Each oCondition In oStep.Conditions
-                    If oCondition.ConditionType = ITradeCondition.enuConditionType.Exit OrElse oCondition.ConditionType = ITradeCondition.enuConditionType.Negative Then
+                    If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual OrElse oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                         'exit condition
                         If oCondition.Stop IsNot Nothing AndAlso TypeOf oCondition.Stop Is CVBAStop AndAlso oCondition.Stop.Compiled Then
                             Dim oVBA As CVBAStop
@@ -629,8 +629,8 @@ Partial Public Class CBlockTradePlans
 
             ' OLE DB binds parameters by position, not by name, so these Add calls must stay
             ' in the same order as the columns in the VALUES list.
-            oCmd.Parameters.Add("@TemplateBase", System.Data.OleDb.OleDbType.WChar, 255, "TemplateBase")
-            oCmd.Parameters.Add("@TradePlanData", System.Data.OleDb.OleDbType.Binary, anTradePlanData.Length, "TradePlanData")
+            oCmd.Parameters.Add("@TemplateBase", OleDb.OleDbType.WChar, 255, "TemplateBase")
+            oCmd.Parameters.Add("@TradePlanData", OleDb.OleDbType.Binary, anTradePlanData.Length, "TradePlanData")
 
             oCmd.Parameters("@TemplateBase").Value = oTemplate.TemplateName
 

@@ -689,7 +689,7 @@ Partial Public Class CBlockTradePlans
                 oTemplate = moTradePlanMgr.EmptyTemplate()
 
                 'Common data.
-                oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.Indicators
+                oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuStocksFutures
                 oTemplate.TemplateName = oReader.ReadString
 
                 'Trade plan data which is its own serialization process.
@@ -885,7 +885,7 @@ Partial Public Class CBlockTradePlans
                 ' the clone, not on oTemplate.LongPlan. CopyLong becomes True only when
                 ' CompareTo returns 0 against the stored short plan.
                 oPlan = moTradePlanMgr.CloneTradePlan(oTemplate.LongPlan)
-                oPlan.SetPlanDirection(IOrder.enuOrderAction.Exit)
+                oPlan.SetPlanDirection(IOrder.enuOrderAction.enuSell)
                 oPlan.LongSide = False
 
                 'Compare will not look at plan dollar goals, but will look

@@ -48,9 +48,9 @@ Partial Public Class CBlockTradePlans
                         oCondition = oStep.Conditions.Item(i)
                         ' Only trigger and filter conditions are turned into scripts. Other
                         ' condition types are skipped even when they hold a VBA rule.
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuTriggerCondition Or _
-                           oCondition.ConditionType = ITradeCondition.enuConditionType.enuFilterCondition Then
-                            If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBACondition Then
+                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+                           oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Then
+                            If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA Then
                                 ' The name comes from the step and condition indexes, so
                                 ' reordering steps or conditions renames their scripts. For
                                 ' example, key "_Trend_7", step 0, condition 2 gives
@@ -68,7 +68,7 @@ Partial Public Class CBlockTradePlans
         If bGotAVBACondition Then
             ' The compile runs only if at least one script was saved. A plan with no steps, or no
             ' VBA conditions, returns True without compiling.
-            CIDE.GetInstance.Compile(enuVBACompileProject.enuCBTradePlan, sVBAKey, False, False, False, False, Date.MinValue, sMsg)
+            CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileTradePlans, sVBAKey, False, False, False, False, Date.MinValue, sMsg)
             ' Any non-blank message counts as failure. A Nothing or whitespace-only message is
             ' success, and sErrorMsg is then left untouched.
             If Not sMsg Is Nothing Then
@@ -76,7 +76,7 @@ Partial Public Class CBlockTradePlans
                     tError = CIDE.GetFailedFileVBAErrorMsg(sMsg)
                     ' The scripts that failed are removed before the error text is built and False
                     ' is returned.
-                    CIDE.DeleteFailedScripts(tError, enumVBAScriptType.TradePlanRuleScript, sVBAKey)
+                    CIDE.DeleteFailedScripts(tError, enumVBAScriptType.enuTradePlans, sVBAKey)
                     sErrorMsg = CIDE.ConvertErrorMsgIntoString(tError, False, True, "Trade Plans")
                     Return False
                 End If
@@ -98,7 +98,7 @@ Partial Public Class CBlockTradePlans
         Dim DI As IO.DirectoryInfo
 
         sKey = VBAKey(sStrategyName, sBlockID)
-        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.TradePlanRuleScript, sKey)
+        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, sKey)
 
         DI = New IO.DirectoryInfo(sPath)
 
@@ -115,7 +115,7 @@ Partial Public Class CBlockTradePlans
         Dim sPath As String
         Dim DI As IO.DirectoryInfo
 
-        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.TradePlanRuleScript, "")
+        sPath = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, "")
 
         DI = New IO.DirectoryInfo(sPath)
 
@@ -145,7 +145,7 @@ Partial Public Class CBlockTradePlans
             sScript = "Return " & sScript
         End If
 
-        CIDE.SaveScript(enumVBAScriptType.TradePlanRuleScript, sVBAKey, sFunction, sScript, True)
+        CIDE.SaveScript(enumVBAScriptType.enuTradePlans, sVBAKey, sFunction, sScript, True)
 
     End Sub
 
@@ -202,7 +202,7 @@ Partial Public Class CBlockTradePlans
             Dim sNativeExceptionInformation As String = String.Empty
 
             Try
-                Return enumNotifyPriority.High
+                Return enumNotifyPriority.enuHighest2
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInformation) = True
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInformation, False)
             End Try
@@ -213,7 +213,7 @@ Partial Public Class CBlockTradePlans
         Dim sNativeExceptionInformation As String = String.Empty
 
         Try
-            If nType <> enumVBAScriptType.IndicatorScript Then Exit Sub
+            If nType <> enumVBAScriptType.enuIndicator Then Exit Sub
             ' Nothing happens until msStrategyPath is set.
             If msStrategyPath Is Nothing Then Exit Sub
 
@@ -238,7 +238,7 @@ Partial Public Class CBlockTradePlans
             ' One indicator entry is enough to trigger a refresh, so the loop stops at the first
             ' one.
             For i = 0 To anType.Length - 1
-                If CInt(anType.GetValue(i)) = CInt(enumVBAScriptType.IndicatorScript) Then
+                If CInt(anType.GetValue(i)) = CInt(enumVBAScriptType.enuIndicator) Then
                     bUpdateDelegates = True
                     Exit For
                 End If
@@ -275,12 +275,12 @@ Partial Public Class CBlockTradePlans
         Dim sNativeExceptionInformation As String = String.Empty
 
         Try
-            If (nType = enuVBACompileProject.enuSignalAlertScript) Then Exit Sub
+            If (nType = enuVBACompileProject.enuCompileAlerts) Then Exit Sub
             ' Trade plan compiles come from CompilePlan and do not cause the stops to be prepared
             ' again.
-            If (nType = enuVBACompileProject.enuCBTradePlan) Then Exit Sub
-            If (nType = enuVBACompileProject.enuCheckListScript) Then Exit Sub
-            If (nType = enuVBACompileProject.enuCBStops) Then Exit Sub
+            If (nType = enuVBACompileProject.enuCompileTradePlans) Then Exit Sub
+            If (nType = enuVBACompileProject.enuCompileSetups) Then Exit Sub
+            If (nType = enuVBACompileProject.enuCompileTradePlans) Then Exit Sub
 
             If moTemplate IsNot Nothing Then
                 PrepareVBAStops(moTemplate.LongPlan)
@@ -299,7 +299,7 @@ Partial Public Class CBlockTradePlans
         Dim sNativeExceptionInformation As String = String.Empty
 
         Try
-            Return moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.eOptions
+            Return moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInformation) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInformation, False)
         End Try

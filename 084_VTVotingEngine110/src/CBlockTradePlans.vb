@@ -104,8 +104,8 @@ Partial Public Class CBlockTradePlans
             If Not moTemplate Is Nothing Then
                 For Each oStep As ITradeStep In moTemplate.LongPlan.Steps
                     For Each oCond As ITradeCondition In oStep.Conditions
-                        If oCond.ConditionType = ITradeCondition.enuConditionType.Stop Or _
-                            oCond.ConditionType = ITradeCondition.enuConditionType.Price Then
+                        If oCond.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+                            oCond.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
 
                             ' Only stop and price conditions with a compiled stop are listed.
                             ' Uncompiled or missing stops are skipped.
@@ -118,8 +118,8 @@ Partial Public Class CBlockTradePlans
 
                 For Each oStep As ITradeStep In moTemplate.ShortPlan.Steps
                     For Each oCond As ITradeCondition In oStep.Conditions
-                        If oCond.ConditionType = ITradeCondition.enuConditionType.Stop Or _
-                            oCond.ConditionType = ITradeCondition.enuConditionType.Price Then
+                        If oCond.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+                            oCond.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
 
                             If Not oCond.Stop Is Nothing AndAlso oCond.Stop.Compiled Then
                                 colStops.Add(oCond.Stop)
@@ -421,7 +421,7 @@ Partial Public Class CBlockTradePlans
     Private Sub ApplySettings(ByVal oIni As CIni)
         ' The entry type is stored as an integer and falls back to AtStart when the key is
         ' missing.
-        mnEntryType = CType(oIni.LoadData("TradePlanExecution", "EnterTrades", CInt(ITradePlan.enuEntryType.AtStart)), ITradePlan.enuEntryType)
+        mnEntryType = CType(oIni.LoadData("TradePlanExecution", "EnterTrades", CInt(ITradePlan.enuEntryType.enuBoth)), ITradePlan.enuEntryType)
         Me.mdSettingsDate = oIni.LoadData("General", "SettingsDate", #1/1/1970#)
     End Sub
 
@@ -520,7 +520,7 @@ Partial Public Class CBlockTradePlans
             'get previous settings
             SaveINISettings(oNewMyIni)
             If Not Me.moBaseTemplate Is Nothing Then
-                If moBaseTemplate.Target = ITradePlanTemplate.enuTemplateTarget.Spread Then
+                If moBaseTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
                     'Safety feature: If we have a spread plan (evil), then ensure that we have copies of our spread sub plans in the trade plan manager.
                     moTradePlanMgr.CreateSpreadPlan(moBaseTemplate.LongPlan, True)
                     moTradePlanMgr.CreateSpreadPlan(moBaseTemplate.ShortPlan, True)

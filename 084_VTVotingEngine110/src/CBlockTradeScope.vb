@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Runtime.Serialization
 Imports System.Runtime.InteropServices
 Imports System.Security.Permissions
-Imports System.Data.OleDb
+Imports OleDb
 Imports ZenveLor
 Imports VelnoMex
 Imports VTVBA110
@@ -621,17 +621,17 @@ Imports VTVBA110
     Public Overrides Sub GetParameterList(ByVal colList As SortedList)
         Dim sNativeStack As String = String.Empty
         Try
-            colList.Add("VoteMethod", enuFieldType.Integer)
-            colList.Add("Long Segment Top", enuFieldType.Integer)
-            colList.Add("Long Cutoff Top", enuFieldType.Single)
-            colList.Add("Long Segment Bottom", enuFieldType.Integer)
-            colList.Add("Long Cutoff Bottom", enuFieldType.Single)
-            colList.Add("Long Min Samples", enuFieldType.Integer)
-            colList.Add("Short Segment Top", enuFieldType.Integer)
-            colList.Add("Short Cutoff Top", enuFieldType.Single)
-            colList.Add("Short Segment Bottom", enuFieldType.Integer)
-            colList.Add("Short Cutoff Bottom", enuFieldType.Single)
-            colList.Add("Short Min Samples", enuFieldType.Integer)
+            colList.Add("VoteMethod", enuFieldType.enuFieldTypeLong)
+            colList.Add("Long Segment Top", enuFieldType.enuFieldTypeLong)
+            colList.Add("Long Cutoff Top", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Long Segment Bottom", enuFieldType.enuFieldTypeLong)
+            colList.Add("Long Cutoff Bottom", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Long Min Samples", enuFieldType.enuFieldTypeLong)
+            colList.Add("Short Segment Top", enuFieldType.enuFieldTypeLong)
+            colList.Add("Short Cutoff Top", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Short Segment Bottom", enuFieldType.enuFieldTypeLong)
+            colList.Add("Short Cutoff Bottom", enuFieldType.enuFieldTypeSingle)
+            colList.Add("Short Min Samples", enuFieldType.enuFieldTypeLong)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -778,7 +778,7 @@ Imports VTVBA110
     End Sub
     Friend ReadOnly Property HigherTimeframesMethod() As enuHigherTimeframesMethod
         Get
-            HigherTimeframesMethod = enuHigherTimeframesMethod.enuNormalized
+            HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign
         End Get
     End Property
 

@@ -281,7 +281,7 @@ Public Class CBlockVoting
         End Try
     End Sub
 
-    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection)
+    Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sLastNativeException As String = String.Empty
 
         Try
@@ -414,11 +414,11 @@ Public Class CBlockVoting
 
         Try
             ' These names must match the keys SetParameters reads.
-            colList.Add("Tolerance", enuFieldType.enuINT)
-            colList.Add("VoteMethod", enuFieldType.enuINT)
-            colList.Add("VotePct", enuFieldType.enuREAL)
-            colList.Add("ConflictResolution", enuFieldType.enuINT)
-            colList.Add("ConflictPct", enuFieldType.enuREAL)
+            colList.Add("Tolerance", enuFieldType.enuFieldTypeLong)
+            colList.Add("VoteMethod", enuFieldType.enuFieldTypeLong)
+            colList.Add("VotePct", enuFieldType.enuFieldTypeSingle)
+            colList.Add("ConflictResolution", enuFieldType.enuFieldTypeLong)
+            colList.Add("ConflictPct", enuFieldType.enuFieldTypeSingle)
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sLastNativeException)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sLastNativeException, False)
         End Try
@@ -929,9 +929,9 @@ Public Class CBlockVoting
             Case enuVoteMethod.enuAnyExtended
                 ' This method returns every direction present OR'd together, so the result can be
                 ' a combined flag rather than a single type.
-                If nNumLongs > 0 Then nType = enuTypes.enuLong
-                If nNumShorts > 0 Then nType = nType Or enuTypes.enuShort
-                If nNumExits > 0 Then nType = nType Or enuTypes.enuExit
+                If nNumLongs > 0 Then nType = enuSignals.enuSignalsLong
+                If nNumShorts > 0 Then nType = nType Or enuSignals.enuSignalsShort
+                If nNumExits > 0 Then nType = nType Or enuSignals.enuSignalsExit
                 Return CType(nType, Integer)
             Case enuVoteMethod.enuAll
                 fPct = 1
@@ -957,11 +957,11 @@ Public Class CBlockVoting
         ' Long is tested before short and short before exit, so a tie at or above the threshold
         ' resolves to long.
         If (nNumLongs > 0) And ((nNumLongs / nTotalSignals) >= fPct) Then
-            Return CInt(enuTypes.enuLong)
+            Return CInt(enuSignals.enuSignalsLong)
         ElseIf (nNumShorts > 0) And ((nNumShorts / nTotalSignals) >= fPct) Then
-            Return CInt(enuTypes.enuShort)
+            Return CInt(enuSignals.enuSignalsShort)
         ElseIf (nNumExits > 0) And ((nNumExits / nTotalSignals) >= fPct) Then
-            Return CInt(enuTypes.enuExit)
+            Return CInt(enuSignals.enuSignalsExit)
         Else
             Return 0
         End If
@@ -994,9 +994,9 @@ Public Class CBlockVoting
                 Return False
         End Select
 
-        If nSig = enuTypes.enuLong Then
+        If nSig = enuSignals.enuSignalsLong Then
             Return (nNumLongs / nTotalSignals >= fPct)
-        ElseIf nSig = enuTypes.enuShort Then
+        ElseIf nSig = enuSignals.enuSignalsShort Then
             Return (nNumShorts / nTotalSignals >= fPct)
         Else
             Return (nNumExits / nTotalSignals >= fPct)
@@ -1042,11 +1042,11 @@ Public Class CBlockVoting
         nSig = atData(nBestVoteIndex).anSig(nBestRecIndex)
 
         If (nSig And mnLongSigMask) <> 0 Then
-            Return CInt(enuTypes.enuLong)
+            Return CInt(enuSignals.enuSignalsLong)
         ElseIf (nSig And mnShortSigMask) <> 0 Then
-            Return CInt(enuTypes.enuShort)
+            Return CInt(enuSignals.enuSignalsShort)
         ElseIf (nSig And 4) <> 0 Then
-            Return CInt(enuTypes.enuExit)
+            Return CInt(enuSignals.enuSignalsExit)
         Else
             Return 0
         End If

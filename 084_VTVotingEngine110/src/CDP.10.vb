@@ -225,7 +225,7 @@ Friend Class COptimizator
         End If
 
         Select Case nOptimizeBy
-            Case enuCalculationType.netProfit
+            Case enuCalculationType.enuCalculationTypeNetProfit
                 If gtsOptimize.TraceVerbose Then
                 End If
 
@@ -235,7 +235,7 @@ Friend Class COptimizator
                     Return True
                 End If
 
-            Case enuCalculationType.annualizedRateOfReturn
+            Case enuCalculationType.enuCalculationTypeAPR
                 If gtsOptimize.TraceVerbose Then
                 End If
 
@@ -244,7 +244,7 @@ Friend Class COptimizator
                     Return True
                 End If
 
-            Case enuCalculationType.OSCHitRate
+            Case enuCalculationType.enuCalculationTypeHitRate
                 If gtsOptimize.TraceVerbose Then
                 End If
 
@@ -253,7 +253,7 @@ Friend Class COptimizator
                     Return True
                 End If
 
-            Case enuCalculationType.averageProfitPerTrade
+            Case enuCalculationType.enuCalculationTypeAvgPerTrade
                 If gtsOptimize.TraceVerbose Then
                 End If
 

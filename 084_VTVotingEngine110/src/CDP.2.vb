@@ -45,7 +45,7 @@ Partial Public Class CDP : Inherits COTDPBase : Implements IDisposable
 
             ' Daily and NA both stand for this series' own periodicity. Only the periodicity
             ' is substituted; nCompression is still compared as passed.
-            If nPeriodicity = enuPeriodicity.Daily Or nPeriodicity = enuPeriodicity.NA Then
+            If nPeriodicity = enuPeriodicity.enuPeriodDaily Or nPeriodicity = enuPeriodicity.enuPeriodInvalid Then
                 nPeriodicity = moPeriod.Periodicity
             End If
             With moTradePeriodPC
@@ -86,7 +86,7 @@ Partial Public Class CDP : Inherits COTDPBase : Implements IDisposable
             ' This uses the same mapping and lookup order as ConvertDateToTBO, so both
             ' directions go through the same trade period for the same arguments. On a handled
             ' error the default Date is returned.
-            If nPeriodicity = enuPeriodicity.Daily Or nPeriodicity = enuPeriodicity.NA Then
+            If nPeriodicity = enuPeriodicity.enuPeriodDaily Or nPeriodicity = enuPeriodicity.enuPeriodInvalid Then
                 nPeriodicity = moPeriod.Periodicity
             End If
 
@@ -315,7 +315,7 @@ Partial Public Class CDP : Inherits COTDPBase : Implements IDisposable
         Try
 
             ' Return if current period is equal or action type.
-            If nType = enuDPConfirmation.Action Then
+            If nType = enuDPConfirmation.enuDPConfirmationTimeFrame Then
                 ' Action at the series' own periodicity and compression returns this object
                 ' itself, with no lookup through moDPMgr.
                 If moPeriod.Periodicity = nPeriodicity Then
@@ -327,7 +327,7 @@ Partial Public Class CDP : Inherits COTDPBase : Implements IDisposable
             End If
 
 
-            If nType = enuDPConfirmation.Action Then
+            If nType = enuDPConfirmation.enuDPConfirmationTimeFrame Then
                 sSymbol = msSymbol
                 sDPCountry = msCountry
                 sDPExchange = msExchange
@@ -372,29 +372,29 @@ Partial Public Class CDP : Inherits COTDPBase : Implements IDisposable
             Try
 
                 Select Case nType
-                    Case enuDPCalculationType.Volatility
+                    Case enuDPCalculationType.enuDPCalculationTypeVolatility
                         oNewCalc = New CCalc_DPVolatility
-                    Case enuDPCalculationType.TrendLines
+                    Case enuDPCalculationType.enuDPCalculationTypeTrendLines
                         oNewCalc = New CCalc_DPTrendLines
-                    Case enuDPCalculationType.ZigZags
+                    Case enuDPCalculationType.enuDPCalculationTypePivotPoints
                         oNewCalc = New CCalc_DPZigZags
-                    Case enuDPCalculationType.SMA
+                    Case enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg
                         oNewCalc = New CCalc_SimpleMovAvg
-                    Case enuDPCalculationType.Median
+                    Case enuDPCalculationType.enuDPCalculationTypeMedian
                         oNewCalc = New CCalc_DPMedian
-                    Case enuDPCalculationType.COTData
+                    Case enuDPCalculationType.enuDPCalculationTypeCOTNetLongData
                         oNewCalc = New CCalc_DPCOTData
-                    Case enuDPCalculationType.PointAndFigure
+                    Case enuDPCalculationType.enuDPCalculationTypePointAndFigure
                         oNewCalc = New CCalc_PointAndFigure
-                    Case enuDPCalculationType.oSWLevels
+                    Case enuDPCalculationType.enuDPCalculationSWLevels
                         oNewCalc = New CCalc_DPSWLevels
-                    Case enuDPCalculationType.EquityCurve
+                    Case enuDPCalculationType.enuDPCalculationEquityCurve
                         oNewCalc = New CCalc_EquityCurve
-                    Case enuDPCalculationType.OptionPLCurves
+                    Case enuDPCalculationType.enuDPCalculationOptionPLCurve
                         oNewCalc = New CCalc_OptionP_LCurves
-                    Case enuDPCalculationType.WildersPivots
+                    Case enuDPCalculationType.enuDPCalculationWildersPivots
                         oNewCalc = New CCalc_WildersPivots
-                    Case enuDPCalculationType.DynamicTarget
+                    Case enuDPCalculationType.enuDPCalculationDynamicTarget
                         oNewCalc = New CCalc_DynamicTarget
                     Case Else
                         modOTError.Log("GetDPCalculation: Unknown calculation type: " & CStr(nType))

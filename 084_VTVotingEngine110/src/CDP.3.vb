@@ -426,7 +426,7 @@ Partial Public Class CDP
                     Array.Copy(mafVolume, fNewVolume, nNumRec)
                     Array.Copy(mafOpenInt, fNewOpenInt, nNumRec)
                 End If
-                If mnSymbolType = enuSymbolType.PairTrader OrElse mnSymbolType = enuSymbolType.Spread Then
+                If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                     ' Pair legs, profit data and option data are shared by reference; only the bar
                     ' arrays are new.
                     oData.PairDP1 = moDp1

@@ -319,7 +319,7 @@ Partial Public Class CDP
 
                     ' Only the latest bar reuses the stored short-term zigzag. Any earlier
                     ' date gets a fresh CCalc_DPZigZags, built below.
-                    oZZ = GetDPCalculation(enuDPCalculationType.ZigsandZags, enuTerm.ShortTerm, laBounds)
+                    oZZ = GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, enuTerm.enuTermShort, laBounds)
                 Else 'Compute and return a pivot points by viewing current data at time of calculation
 
                     oZZ = New CCalc_DPZigZags
@@ -340,9 +340,9 @@ Partial Public Class CDP
                     End Try
                 End If
 
-                If nPivotPointType = enuPivotPointType.HighTurningPoint Then
+                If nPivotPointType = enuPivotPointType.enuPeak Then
                     lNumRec = oZZ.IntegerData(CCalculationsBase.ePoints.HighTurningPoint, lIndex)
-                ElseIf nPivotPointType = enuPivotPointType.LowTurningPoint Then
+                ElseIf nPivotPointType = enuPivotPointType.enuValley Then
                     lNumRec = oZZ.IntegerData(CCalculationsBase.ePoints.LowTurningPoint, lIndex)
                 Else
                     ' For any other pivot type, the larger of the two turning-point values is
@@ -495,7 +495,7 @@ Partial Public Class CDP
             ' The child is built before any existing entry is touched. If creation returns
             ' Nothing, the old entry under the same key is still removed and nothing replaces
             ' it.
-            oChildDP = CreateChildDP(nPeriodicity, nCompression, enuPeriodicity.Undefined, 1, nOffset, bLabelUpperInterval)
+            oChildDP = CreateChildDP(nPeriodicity, nCompression, enuPeriodicity.enuPeriodInvalid, 1, nOffset, bLabelUpperInterval)
 
             If mcolChildDPs.ContainsKey(sKey) Then mcolChildDPs.Remove(sKey)
             If Not oChildDP Is Nothing Then mcolChildDPs.Add(sKey, oChildDP)
@@ -539,17 +539,17 @@ Partial Public Class CDP
             Dim oTradePeriodPC As INSTradePeriodPC
             ' With no base periodicity on the align period, daily history with compression 1
             ' is used as the base.
-            If oAlignPeriod.BasePeriodicity = enuPeriodicity.None Then
-                oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, enuPeriodicity.dyHist, 1, enuNSTimeZone.MarketLocal, lOffset, oDP.Periodicity, True, Nothing)
+            If oAlignPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, enuPeriodicity.enuPeriodDaily, 1, enuNSTimeZone.enuTZInvalid, lOffset, oDP.Periodicity, True, Nothing)
             Else
-                oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, enuNSTimeZone.MarketLocal, lOffset, oDP.Periodicity, True, Nothing)
+                oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, oDP.Exchange, oAlignPeriod.Periodicity, oAlignPeriod.Compression, oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, lOffset, oDP.Periodicity, True, Nothing)
             End If
             dPrevAlignedDate = oTradePeriodPC.MakeTradeDate(dAlignToDate)
             lOffset = oDP.TradePeriodPC.NumTradeBarsBetween(dPrevAlignedDate, dAlignToDate)
             ' Example: 2 bars between the dates with a DP compression of 5 gives an offset of
             ' 10.
             iOffset = lOffset * oDP.Compression
-            If oAlignPeriod.Periodicity = enuPeriodicity.Weekly AndAlso oAlignPeriod.Compression = 1 AndAlso oDP.Periodicity = enuPeriodicity.Daily AndAlso oDP.Compression = 1 Then
+            If oAlignPeriod.Periodicity = enuPeriodicity.enuPeriodWeekly AndAlso oAlignPeriod.Compression = 1 AndAlso oDP.Periodicity = enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 'handle Day of Week here
                 oDayOfWeek = CType(1 + iOffset, DayOfWeek)
 

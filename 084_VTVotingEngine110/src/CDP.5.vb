@@ -6,7 +6,6 @@ Imports VelnoMex
 Partial Public Class CDP
     Inherits COTDPBase
 
-    Private Const DATE_EPSILON As Double = 0.000005787037037037037 '''' 1/172800 == 1/2 a second  
 
     ''' <summary>
     ''' Gives where dAlignToDate falls inside its oAlignPeriod bar, counted in oDP base units (trade
@@ -29,16 +28,16 @@ Partial Public Class CDP
             
             ' With no base periodicity the align period is looked up as Daily/1. lDeltaOffset is
             ' still 0 at either call.
-            If oAlignPeriod.BasePeriodicity = enuPeriodicity.None Then
+            If oAlignPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
                 oTradePeriodPC = goTradePeriodMgr.GetReferenceEx( _
                         oDP.Symbol, _
                         oDP.Country, _
                         oDP.Exchange, _
-                        enuPeriodicity.Daily, _
+                        enuPeriodicity.enuPeriodDaily, _
                         1, _
                         oAlignPeriod.BasePeriodicity, _
                         oAlignPeriod.BaseCompression, _
-                        enuNSTimeZone.None, _
+                        enuNSTimeZone.enuTZInvalid, _
                         lDeltaOffset, _
                         oDP.Periodicity, True, Nothing)
             Else
@@ -50,7 +49,7 @@ Partial Public Class CDP
                         oAlignPeriod.Compression, _
                         oAlignPeriod.BasePeriodicity, _
                         oAlignPeriod.BaseCompression, _
-                        enuNSTimeZone.None, _
+                        enuNSTimeZone.enuTZInvalid, _
                         lDeltaOffset, _
                         oDP.Periodicity, True, Nothing)
             End If
@@ -63,9 +62,9 @@ Partial Public Class CDP
 
             '''' Adjust for the sourceDP's offset first by simpling move the 
             '''' the target date up by the source DP offset * compression.
-            If oAlignPeriod.Periodicity = enuPeriodicity.Monthly AndAlso _
+            If oAlignPeriod.Periodicity = enuPeriodicity.enuPeriodMonthly AndAlso _
                     oAlignPeriod.Compression = 1 AndAlso _
-                    oDP.Periodicity = enuPeriodicity.Weekly AndAlso _
+                    oDP.Periodicity = enuPeriodicity.enuPeriodWeekly AndAlso _
                             oDP.Compression = 1 Then
                 lRetVal = lOverallDeltaOffset
                 If bUpperInterval Then
@@ -150,7 +149,7 @@ Partial Public Class CDP
                                                         nCompression, _
                                                         nBasePeriodicity, _
                                                         nBaseCompression, _
-                                                        enuNSTimeZone.None, _
+                                                        enuNSTimeZone.enuTZInvalid, _
                                                         nChildOffset, _
                                                         moPeriod.Periodicity, False, Nothing)
 
@@ -175,9 +174,9 @@ Partial Public Class CDP
 
         If bDatesToUpperInterval Then
 
-            If nPeriodicity = enuPeriodicity.Monthly And _
+            If nPeriodicity = enuPeriodicity.enuPeriodMonthly And _
                     nCompression = 1 And _
-                moPeriod.Periodicity = enuPeriodicity.Weekly And _
+                moPeriod.Periodicity = enuPeriodicity.enuPeriodWeekly And _
                         moPeriod.Compression = 1 Then
                 ' Steps back one source bar, mirroring the +1 and wrap in CalcDPOffset: offset 0
                 ' becomes 4.
@@ -208,7 +207,7 @@ Partial Public Class CDP
                                                             nCompression, _
                                                             nBasePeriodicity, _
                                                             nBaseCompression, _
-                                                            enuNSTimeZone.None, _
+                                                            enuNSTimeZone.enuTZInvalid, _
                                                             lTemp, _
                                                             moPeriod.Periodicity, False, Nothing)
 
@@ -248,8 +247,8 @@ Partial Public Class CDP
         Dim dSevenDays As TimeSpan
 
 
-        If moPeriod.Periodicity <> enuPeriodicity.Weekly Then Return Nothing
-        If nPeriodicity <> enuPeriodicity.Monthly Then Return Nothing
+        If moPeriod.Periodicity <> enuPeriodicity.enuPeriodWeekly Then Return Nothing
+        If nPeriodicity <> enuPeriodicity.enuPeriodMonthly Then Return Nothing
 
         dSevenDays = New TimeSpan(7, 0, 0, 0)
         oChildDP = New CDP()
@@ -620,7 +619,7 @@ Partial Public Class CDP
             '''' bVT is a specific flag to indicate we really want to handle
             '''' the original high/low percentages, high frequency
             '''' which were not checked on the upside at all.
-            If Periodicity <> enuPeriodicity.Daily Then
+            If Periodicity <> enuPeriodicity.enuPeriodDaily Then
                 ' The same previous bar then gives a band of 1.6 to 5000.
                 fPossibleNewLow = 0.02
                 fPossibleNewHigh = 50
@@ -929,7 +928,7 @@ Partial Public Class CDP
             End If
 
             ' Forex, Spot and CashIndex symbols are exempt from this check.
-            If mnSymbolType <> enuSymbolType.Forex AndAlso mnSymbolType <> enuSymbolType.Spot AndAlso mnSymbolType <> enuSymbolType.CashIndex AndAlso (originalClose >= Raise OrElse originalClose <= Fall) Then
+            If mnSymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeIndex AndAlso (originalClose >= Raise OrElse originalClose <= Fall) Then
                 modOTError.Log("{0} {1}/{2}, Bad data (high percentage change) on {3}, record removed. O:{4} H:{5} L:{6} C:{7}, Ceiling={8}, Floor={9}", _
                                New Object() {msSymbol, moPeriod.Periodicity, moPeriod.Compression, madDate(lRecNum), mafOpen(lRecNum), mafHigh(lRecNum), mafLow(lRecNum), mafClose(lRecNum), Raise, Fall})
 

@@ -20,7 +20,6 @@ Imports VTReportingAPI110
 Partial Public Class CDP
 	Inherits COTDPBase
 
-	Private Const TIMEOUT As Int32 = 10000
 
 	'this is what is used to calculate the data points		
 	'this is the trade time period for this data point
@@ -93,8 +92,8 @@ Partial Public Class CDP
 				' When bars are built from a non-tick base period and not updated per tick, only a
 				' completed base bar is fed in. Any other tick is dropped with -1, and the base
 				' bar's OHLC replaces the tick values.
-				If moPeriod.Calculated AndAlso Not mbUpdateOnTicks AndAlso Not bHistorical AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.Tick Then
-					If moPeriod.Periodicity = enuPeriodicity.HeikinAshi Then
+				If moPeriod.Calculated AndAlso Not mbUpdateOnTicks AndAlso Not bHistorical AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodTicks Then
+					If moPeriod.Periodicity = enuPeriodicity.enuPeriodHeikinAshi Then
 						If Not GetBarFromBasePC(dTradeDate, fOpen, fHigh, fLow, fLast, fVolume, bNewHABar) Then
 							nNumBarsAdded = -1
 							Exit Sub
@@ -107,15 +106,15 @@ Partial Public Class CDP
 				End If
 
 				Select Case moPeriod.Periodicity
-					Case enuPeriodicity.Tick
+					Case enuPeriodicity.enuPeriodTicks
 						bUpdateBar = nTickCount > 0
 						nTickCount = (nTickCount + 1) Mod moPeriod.Compression
 
-					Case enuPeriodicity.Volume
+					Case enuPeriodicity.enuPeriodVolume
 						ProcessTickVolume(dTradeDate, fLast, fVolume, bProcessDP, nNumBarsAdded)
 						Exit Sub
 
-					Case enuPeriodicity.Range
+					Case enuPeriodicity.enuPeriodRange
 						If bNewBaseBar Then
 							' The base bar is replayed as a price path: open, low, high, close
 							' when it closed up, and open, high, low, close otherwise. Each later
@@ -138,11 +137,11 @@ Partial Public Class CDP
 						ProcessTickRange(dTradeDate, fLast, fVolume, bProcessDP, nNumBarsAdded)
 						Exit Sub
 
-					Case enuPeriodicity.ThreeLineBreak
+					Case enuPeriodicity.enuPeriodThreeLineBreak
 						ProcessTickThreeLineBreak(dTradeDate, fLast, fVolume, bProcessDP, nNumBarsAdded)
 						Exit Sub
 
-					Case enuPeriodicity.HeikinAshi
+					Case enuPeriodicity.enuPeriodHeikinAshi
 						' Heikin-Ashi bars change only when a base bar completes or during
 						' historical loading. Plain live ticks leave them untouched.
 						If bNewBaseBar OrElse bHistorical Then
@@ -150,7 +149,7 @@ Partial Public Class CDP
 						End If
 						Exit Sub
 
-					Case enuPeriodicity.Renko
+					Case enuPeriodicity.enuPeriodRenko
 						If bNewBaseBar Then
 							If fLast > fOpen Then
 								If mbUseOHLCForNTB Then
@@ -169,7 +168,7 @@ Partial Public Class CDP
 						ProcessTickRenko(dTradeDate, fLast, fVolume, bProcessDP, nNumBarsAdded)
 						Exit Sub
 
-					Case enuPeriodicity.PointAndFigure
+					Case enuPeriodicity.enuPeriodPointAndFigure
 						If bNewBaseBar Then
 							If fLast > fOpen Then
 								If mbUseOHLCForNTB Then
@@ -213,12 +212,12 @@ Partial Public Class CDP
 
 		' In ATR mode the bar size scales with the base period's average volume, for example 0.5 ×
 		' 3000 = 1500. The base period is 1-minute when the base is ticks.
-		If mnCalcParamUnit = enuPriceUnit.ATR Then
+		If mnCalcParamUnit = enuPriceUnit.enuPriceUnitATR Then
 			Dim oBaseDP As CNSDPBase
-			If moPeriod.BasePeriodicity = enuPeriodicity.Tick Then
-				oBaseDP = GetDP(enuDPConfirmation.None, enuPeriodicity.Minute, 1)
+			If moPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+				oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodMinutes, 1)
 			Else
-				oBaseDP = GetDP(enuDPConfirmation.None, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
+				oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
 			End If
 			If oBaseDP Is Nothing Then
 				Exit Sub
@@ -235,7 +234,7 @@ Partial Public Class CDP
 			End If
 
 			Dim oCalc As CCalculationsBase
-			oCalc = CType(CObj(oBaseDP), COTDPBase).GetDPCalculation(enuDPCalculationType.AverageVolume, enuTerm.ShortTerm, New Single() {mnCalcATRPeriods, 5})
+			oCalc = CType(CObj(oBaseDP), COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermShort, New Single() {mnCalcATRPeriods, 5})
 			If oCalc.ArraySingleData(0) Is Nothing Then
 				Exit Sub
 			End If
@@ -291,10 +290,10 @@ Partial Public Class CDP
 		Dim lStartRec As Integer
 
 		Select Case mnCalcParamUnit
-			Case enuPriceUnit.Points
+			Case enuPriceUnit.enuPriceUnitPoints
 				fRange = mfCalcParam
 
-			Case enuPriceUnit.Percent
+			Case enuPriceUnit.enuPriceUnitPercent
 				' The percent range is taken from the low on an upward break, the high on a
 				' downward break, and the close otherwise. A 1% range on a low of 100 gives 1.0.
 				' With no bars the range stays 0, which is harmless because the first tick only
@@ -309,14 +308,14 @@ Partial Public Class CDP
 					End If
 				End If
 
-			Case enuPriceUnit.ATR
+			Case enuPriceUnit.enuPriceUnitATR
 				Dim fATR As Single
 				Dim lRec As Integer
 				Dim oBaseDP As CNSDPBase
-				If moPeriod.BasePeriodicity = enuPeriodicity.Tick Then
-					oBaseDP = GetDP(enuDPConfirmation.None, enuPeriodicity.Minute, 1)
+				If moPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+					oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodMinutes, 1)
 				Else
-					oBaseDP = GetDP(enuDPConfirmation.None, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
+					oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
 				End If
 				If oBaseDP Is Nothing Then
 					Exit Sub
@@ -511,11 +510,11 @@ Partial Public Class CDP
 
 	Private Sub ProcessTickRenko(ByVal dTime As DateTime, ByVal fLast As Single, ByVal fVolume As Single, ByVal bProcessDP As Boolean, ByRef nNumBarsAdded As Integer)
 		Select Case mnCalcParamUnit
-			Case enuPriceUnit.Points
+			Case enuPriceUnit.enuPriceUnitPoints
 				ProcessTickRenkoPoints(dTime, fLast, fVolume, bProcessDP, nNumBarsAdded)
-			Case enuPriceUnit.Percent
+			Case enuPriceUnit.enuPriceUnitPercent
 				ProcessTickRenkoPercent(dTime, fLast, fVolume, bProcessDP, nNumBarsAdded)
-			Case enuPriceUnit.ATR
+			Case enuPriceUnit.enuPriceUnitATR
 				ProcessTickRenkoATR(dTime, fLast, fVolume, bProcessDP, nNumBarsAdded)
 			Case Else
 				Throw New ApplicationException("Invalid period parameter: Unit=" & mnCalcParamUnit.ToString())
@@ -629,10 +628,10 @@ Partial Public Class CDP
 		Dim lStartRec As Integer
 		Dim oBaseDP As CNSDPBase
 
-		If moPeriod.BasePeriodicity = enuPeriodicity.Tick Then
-			oBaseDP = GetDP(enuDPConfirmation.None, enuPeriodicity.Minute, 1)
+		If moPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+			oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodMinutes, 1)
 		Else
-			oBaseDP = GetDP(enuDPConfirmation.None, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
+			oBaseDP = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
 		End If
 		If oBaseDP Is Nothing Then
 			Exit Sub

@@ -25,7 +25,7 @@ Partial Public Class CDP
         Dim dOpenCalcDateEx As Date = dTime ' If open calc date exists, it will be used
 
         If mlNumRec = 0 Then
-            If mnCalcParamUnit = enuPriceUnit.Points Then
+            If mnCalcParamUnit = enuPriceUnit.enuPriceUnitPoints Then
                 ' The first bar is floored to a multiple of mfUserParam1, but never below 0.01.
                 ' Example: price 103.7 with 5 gives 100.
                 Call CreateNewBar(CSng(Math.Max(Math.Floor(fPrice / mfUserParam1) * mfUserParam1, 0.01)), fVolume, dTime, dTime, bProcessDP, nNumBarsAdded)
@@ -135,9 +135,9 @@ NoNewBar:
 
         If bReversing Then
             Select Case Me.mnCalcParamUnit
-                Case enuPriceUnit.Points
+                Case enuPriceUnit.enuPriceUnitPoints
                     fBoxSize = Me.mfCalcParam
-                Case enuPriceUnit.Percent
+                Case enuPriceUnit.enuPriceUnitPercent
                     If mlNumRec = 0 Then
                         ' Percent boxes scale with price. Example: close 50 and 2 percent give a
                         ' box of 1.0.
@@ -145,15 +145,15 @@ NoNewBar:
                     Else
                         fBoxSize = mafClose(mlNumRec - 1) * Me.mfCalcParam / 100.0!
                     End If
-                Case enuPriceUnit.ATR
+                Case enuPriceUnit.enuPriceUnitATR
                     Dim fATR As Single
                     Dim nBarNum As Integer
                     Dim oBaseDP As CNSDPBase
                     ' For tick periods the ATR is taken from the one-minute series.
-                    If Me.moPeriod.BasePeriodicity = enuPeriodicity.Tick Then
-                        oBaseDP = Me.GetDP(enuDPConfirmation.NotConfirmed, enuPeriodicity.Minute, 1)
+                    If Me.moPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                        oBaseDP = Me.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodMinutes, 1)
                     Else
-                        oBaseDP = Me.GetDP(enuDPConfirmation.NotConfirmed, Me.moPeriod.BasePeriodicity, Me.moPeriod.BaseCompression)
+                        oBaseDP = Me.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, Me.moPeriod.BasePeriodicity, Me.moPeriod.BaseCompression)
                     End If
                     If oBaseDP Is Nothing Then Return False
                     nBarNum = oBaseDP.FindRecordByDate(dTime)
@@ -391,7 +391,7 @@ NoNewBar:
             mbAdjustDailyData = bAdjustDailyData
             moDataLock.AcquireWriterLock(TIMEOUT)
             Try
-                If nNumBars <= 0 Or Me.moPeriod.Periodicity = enuPeriodicity.Custom Or Me.moPeriod.Periodicity = enuPeriodicity.None Or Me.moPeriod.Compression <= 0 Then Exit Function
+                If nNumBars <= 0 Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Compression <= 0 Then Exit Function
 
                 Dim alTBO(nNumBars - 1) As Integer
                 ' AdjustData compacts the arrays in place and lowers nNumBars to the bars it kept.
@@ -532,11 +532,11 @@ NoNewBar:
             If Me.moPeriod.TimeBased OrElse (Me.moPeriod.Periodicity = Me.moPeriod.BasePeriodicity AndAlso _
                 Me.moPeriod.Compression = Me.moPeriod.BaseCompression) Then
                 oTradePeriodPC = moTradePeriodPC
-            ElseIf Me.moPeriod.BasePeriodicity = enuPeriodicity.Tick Then
-                oTradePeriodPC = goTradePeriodMgr.GetReference("", Me.msCountry, Me.msExchange, enuPeriodicity.Minute, 1, enuNSTimeZone.Display, Nothing)
+            ElseIf Me.moPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                oTradePeriodPC = goTradePeriodMgr.GetReference("", Me.msCountry, Me.msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, Nothing)
             Else
                 oTradePeriodPC = goTradePeriodMgr.GetReference( _
-                    "", Me.msCountry, Me.msExchange, Me.moPeriod.BasePeriodicity, Me.moPeriod.BaseCompression, enuNSTimeZone.Display, Nothing)
+                    "", Me.msCountry, Me.msExchange, Me.moPeriod.BasePeriodicity, Me.moPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, Nothing)
             End If
 
             For i As Integer = 0 To nNumBars - 1
@@ -652,7 +652,7 @@ NoNewBar:
         Try
             Dim nLastBarNum As Integer = -1
 
-            If nTicks <= 0 Or Me.moPeriod.Periodicity = enuPeriodicity.Custom Or Me.moPeriod.Periodicity = enuPeriodicity.None Or Me.moPeriod.Compression <= 0 Then
+            If nTicks <= 0 Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Compression <= 0 Then
                 nLastBarNum = -1
                 Exit Function
             End If

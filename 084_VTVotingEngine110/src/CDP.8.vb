@@ -202,7 +202,7 @@ Partial Public Class CDP
 
             ' Spreads and continuous contracts are built only for daily or weekly data; any other
             ' periodicity returns Nothing.
-            If nPeriod <> enuPeriodicity.Daily AndAlso nPeriod <> enuPeriodicity.Weekly Then
+            If nPeriod <> enuPeriodicity.enuPeriodDaily AndAlso nPeriod <> enuPeriodicity.enuPeriodWeekly Then
                 Return Nothing
             End If
             'Check to make sure both have the same periodicity
@@ -217,7 +217,7 @@ Partial Public Class CDP
 
             ' The tick size is taken from the first leg only when it is a futures symbol;
             ' otherwise it stays 0.
-            If oDP1.SymbolType = enuSymbolType.Futures Then
+            If oDP1.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
                 fTickSize = oDP1.TickSize
             End If
 
@@ -422,7 +422,7 @@ Partial Public Class CDP
             Dim fOpenDiff As Single
             Dim oDP As CDP = New CDP
 
-            If nPeriod <> enuPeriodicity.Daily AndAlso nPeriod <> enuPeriodicity.Weekly Then
+            If nPeriod <> enuPeriodicity.enuPeriodDaily AndAlso nPeriod <> enuPeriodicity.enuPeriodWeekly Then
                 Return Nothing
             End If
 
@@ -570,22 +570,22 @@ Partial Public Class CDP
         End If
 
         Select Case nPriceType
-            Case enuPrice.pClose
+            Case enuPrice.enuClose
                 Return oDp.Close(nRec)
 
-            Case enuPrice.pHigh
+            Case enuPrice.enuHigh
                 Return oDp.High(nRec)
 
-            Case enuPrice.pLow
+            Case enuPrice.enuLow
                 Return oDp.Low(nRec)
 
-            Case enuPrice.pOpen
+            Case enuPrice.enuOpen
                 Return oDp.Open(nRec)
 
-            Case enuPrice.pVolume
+            Case enuPrice.enuVolume
                 Return oDp.Volume(nRec)
 
-            Case enuPrice.pOpenInterest
+            Case enuPrice.enuOpenInterest
                 Return oDp.OpenInt(nRec)
 
         End Select

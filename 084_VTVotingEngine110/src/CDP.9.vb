@@ -103,15 +103,15 @@ Partial Public Class CDP
         bSuccess = True
 
         Select Case moPeriod.Periodicity
-            Case enuPeriodicity.CURPER_TICKS
+            Case enuPeriodicity.enuPeriodTicks
                 bSuccess = CalculateTicks(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, adDate, adCloseDate, anTBO)
-            Case enuPeriodicity.CURPER_VOLUME, enuPeriodicity.CURPER_TICKBARS
+            Case enuPeriodicity.enuPeriodVolume, enuPeriodicity.enuPeriodTicks
                 bSuccess = CalculateGeneric(nMaxNumBars, nNumBars, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, adDate, adCloseDate, anTBO)
-            Case enuPeriodicity.CURPER_HEIKINASHI
+            Case enuPeriodicity.enuPeriodHeikinAshi
                 bSuccess = CalculateHeikinAshi(nMaxNumBars, nNumBars, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, adDate, adCloseDate, anTBO)
-            Case enuPeriodicity.CURPER_PNF, _
-                enuPeriodicity.CURPER_RENKO, _
-                enuPeriodicity.CURPER_RANGEBARS
+            Case enuPeriodicity.enuPeriodPointAndFigure, _
+                enuPeriodicity.enuPeriodRenko, _
+                enuPeriodicity.enuPeriodRange
                 bSuccess = CalculateGenericEx(nMaxNumBars, nNumBars, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, adDate, adCloseDate, anTBO)
             ' Time-based periodicities need no conversion. True is returned and the arrays are
             ' left as passed in.
@@ -131,7 +131,7 @@ Partial Public Class CDP
         ReDim afOpenInt(0 To nNumBars - 1)
         ReDim adCloseDate(0 To nNumBars - 1)
 
-        oTP = Me.TradePeriod(enuPeriodicity.CURPER_MINUTES, 1)
+        oTP = Me.TradePeriod(enuPeriodicity.enuPeriodMinutes, 1)
 
         'compute the intraday close time of each tick and update the close date array
         For i = 0 To nNumBars - 1
@@ -158,7 +158,7 @@ Partial Public Class CDP
         oNewDP.InitialSize = mlNumRec + Math.Max(nNumBars, nMaxNumBars)
 
         'If backfilling (data is going backwards)..
-        If mnCalcParamUnit = enuPriceUnit.LOT_POINTS Then
+        If mnCalcParamUnit = enuPriceUnit.enuPriceUnitPoints Then
 
             'Load the data in reverse order...
             For i = nNumBars - 1 To 0 Step -1
@@ -186,13 +186,13 @@ Partial Public Class CDP
             ' With no existing bars, the start is moved to a calendar boundary so the first built
             ' bar is not a partial period. If no boundary is found, the start stays where it was,
             ' which is 0 unless backfill set it.
-            nOldStart = AdjustStartRec(TradePeriod(enuPeriodicity.CURPER_DAYS, 1), adDate, nNumBars, nOldStart)
+            nOldStart = AdjustStartRec(TradePeriod(enuPeriodicity.enuPeriodDaily, 1), adDate, nNumBars, nOldStart)
         End If
 
         ' On an intraday feed whose base is not ticks, the newest input bar is skipped here too.
         ' This keeps the same cut-off as CalculateGenericEx, so both feed NewBarInBasePC in the
         ' same way.
-        nLastCalcRec = TIIf(Not (goIDataServer.IntradayDataFeed AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.CURPER_TICKS), nNumBars - 1, nNumBars - 2)
+        nLastCalcRec = TIIf(Not (goIDataServer.IntradayDataFeed AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodTicks), nNumBars - 1, nNumBars - 2)
 
         ' Clamp so that a single input bar still indexes record 0.
         If nLastCalcRec < 0 Then nLastCalcRec = 0
@@ -272,7 +272,7 @@ Partial Public Class CDP
         oNewDP.InitialSize = mlNumRec + Math.Max(nNumBars, nMaxNumBars)
 
         'If backfilling (data is going backwards)..
-        If mnCalcParamUnit = enuPriceUnit.LOT_POINTS Then
+        If mnCalcParamUnit = enuPriceUnit.enuPriceUnitPoints Then
             'Load the data in reverse order...
             For i = nNumBars - 1 To 0 Step -1
                 j = 0
@@ -312,14 +312,14 @@ Partial Public Class CDP
             oNewDP.madCloseDate(oNewDP.NumRec - 1) = madCloseDate(mlNumRec - 1)
 
         Else
-            nOldStart = AdjustStartRec(TradePeriod(enuPeriodicity.CURPER_DAYS, 1), adDate, nNumBars, nOldStart)
+            nOldStart = AdjustStartRec(TradePeriod(enuPeriodicity.enuPeriodDaily, 1), adDate, nNumBars, nOldStart)
         End If
 
         ' On an intraday feed whose base is not ticks, the newest input bar is left out and
         ' mdLastCalcDate stops at the one before it. NewBarInBasePC later supplies the bar at
         ' NumRec - 2 once a newer base bar appears, which matches this cut-off. With tick input,
         ' every record is used.
-        nLastCalcRec = TIIf(Not (goIDataServer.IntradayDataFeed AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.CURPER_TICKS), nNumBars - 1, nNumBars - 2)
+        nLastCalcRec = TIIf(Not (goIDataServer.IntradayDataFeed AndAlso moPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodTicks), nNumBars - 1, nNumBars - 2)
 
         If nLastCalcRec < 0 Then nLastCalcRec = 0
 
@@ -448,7 +448,7 @@ Partial Public Class CDP
             If VelnoMex.CPeriod.HasParameters(moPeriod.Periodicity) Then
                 VelnoMex.CPeriod.ParsePeriodParams(moPeriod.Parameters, mnCalcParamUnit, mfCalcParam, mnCalcATRPeriods, mfUserParam1, mbUpdateOnTicks)
                 ' For PnF, a non-positive user parameter falls back to 1.
-                If moPeriod.Periodicity = enuPeriodicity.CURPER_PNF AndAlso mfUserParam1 <= 0 Then
+                If moPeriod.Periodicity = enuPeriodicity.enuPeriodPointAndFigure AndAlso mfUserParam1 <= 0 Then
                     mfUserParam1 = 1
                 End If
             End If
@@ -462,14 +462,14 @@ Partial Public Class CDP
         moSeasonalityData = oSeasonalityData
         mcolChildDPs = New Dictionary(Of String, CDP)
         ' Bad-tick filtering is off for forex, basis and spread symbols.
-        mbFilterBadTicks = mnSymbolType <> enuSymbolType.FOREX AndAlso mnSymbolType <> enuSymbolType.BASIS AndAlso mnSymbolType <> enuSymbolType.SPREAD
+        mbFilterBadTicks = mnSymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeFutureSpread AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeStockSpread
         mdOpenCalcDate = Date.MinValue
 
         ' OHLC decomposition is used only when renko, range or PnF is set to the ADHOC calculation
         ' price.
-        mbUseOHLCForNTB = moPeriod.Periodicity = enuPeriodicity.CURPER_RENKO AndAlso goGlobals.RenkoCalculationPrice = enuNTBCalcPrice.ADHOC _
-            OrElse moPeriod.Periodicity = enuPeriodicity.CURPER_RANGEBARS AndAlso goGlobals.RangeBarCalculationPrice = enuNTBCalcPrice.ADHOC _
-            OrElse moPeriod.Periodicity = enuPeriodicity.CURPER_PNF AndAlso goGlobals.PFCalculationPrice = enuNTBCalcPrice.ADHOC
+        mbUseOHLCForNTB = moPeriod.Periodicity = enuPeriodicity.enuPeriodRenko AndAlso goGlobals.RenkoCalculationPrice = enuNTBCalcPrice.enuOpenHighLowClose _
+            OrElse moPeriod.Periodicity = enuPeriodicity.enuPeriodRange AndAlso goGlobals.RangeBarCalculationPrice = enuNTBCalcPrice.enuOpenHighLowClose _
+            OrElse moPeriod.Periodicity = enuPeriodicity.enuPeriodPointAndFigure AndAlso goGlobals.PFCalculationPrice = enuNTBCalcPrice.enuOpenHighLowClose
 
         ' A variable tick size is assumed only for ASX when the trade period gives a tick size of
         ' 0.
@@ -479,7 +479,7 @@ Partial Public Class CDP
     Private Function NewBarInBasePC(ByRef dTime As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fLast As Single, ByRef fVolume As Single) As Boolean
         Dim dBTime As Date
 
-        Dim oBaseDP As CNSDPBase = GetDP(enuDPConfirmation.CONFIRMED, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
+        Dim oBaseDP As CNSDPBase = GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, moPeriod.BasePeriodicity, moPeriod.BaseCompression)
         ' At least two base bars are needed, because the completed bar is the one before the
         ' newest.
         If oBaseDP Is Nothing OrElse oBaseDP.NumRec < 2 Then Return False

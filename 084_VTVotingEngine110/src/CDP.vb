@@ -414,7 +414,7 @@ Partial Public Class CDP
             Try
                 ' The default ATR always uses 14 periods; ATREx takes the period count as a
                 ' parameter. The data lock is not taken here.
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.et_ATR, enuTerm.term_None, New Single() {14}), CATRCalc).SingleData(0, nRec)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CATRCalc).SingleData(0, nRec)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
@@ -426,7 +426,7 @@ Partial Public Class CDP
             Dim sTrace As String = String.Empty
 
             Try
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.et_ATR, enuTerm.term_None, New Single() {14}), CATRCalc).ArraySingleData(0)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CATRCalc).ArraySingleData(0)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
@@ -441,7 +441,7 @@ Partial Public Class CDP
             Dim sTrace As String = String.Empty
 
             Try
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.et_ATR, enuTerm.term_None, New Single() {lPeriods}), CATRCalc).SingleData(0, nRec)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {lPeriods}), CATRCalc).SingleData(0, nRec)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
@@ -517,7 +517,7 @@ Partial Public Class CDP
             Try
                 ' Funds and indices always use the stored mdTickSize, even when
                 ' mbVariableTickSize is set.
-                If mnSymbolType = enuSymbolType.Fund OrElse mnSymbolType = enuSymbolType.PostCloseIndex OrElse mnSymbolType = enuSymbolType.Index Then Return mdTickSize
+                If mnSymbolType = enuSymbolType.enuSymbolTypeFund OrElse mnSymbolType = enuSymbolType.enuSymbolTypeIndex OrElse mnSymbolType = enuSymbolType.enuSymbolTypeIndex Then Return mdTickSize
                 ' Variable tick size is tiered on the last close: below 0.1 gives 0.001, 0.1
                 ' up to below 2.0 gives 0.005, and 2.0 and above gives 0.01. With no bars it
                 ' is 0.01. A close of 1.25 gives 0.005.

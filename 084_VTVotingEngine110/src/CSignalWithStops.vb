@@ -344,7 +344,7 @@ Public Class CSignalWithStops
             If Not mbRealSignal Then
                 Dim bCreated As Boolean
 
-                If moPicture.GetDefaultSettings(enuGraphType.enuSIGNALWITHSTOPS, abySettings) Then
+                If moPicture.GetDefaultSettings(enuGraphType.enuGraphTypeSignal, abySettings) Then
                     SetDefaultSettings(CType(abySettings, Byte()))
                 Else
                     bCreated = CreateAllTables()
@@ -446,15 +446,15 @@ Public Class CSignalWithStops
                     GetProperties = mbRealSignal
                 Case enuSignalProp.enuTag
                     GetProperties = mtSettings.nTag
-                Case enuGraphProp.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     GetProperties = mtSettings.nChartZone
-                Case enuGraphProp.enuPeriodicity
+                Case enuGraphProp.enuGraphPropDataPeriod
                     GetProperties = mtSettings.nPeriodicity
-                Case enuGraphProp.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     GetProperties = mtSettings.nCompression
-                Case enuGraphProp.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     GetProperties = mtSettings.sTPExchange
-                Case enuGraphProp.enuShowXOverTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     GetProperties = mtSettings.bShowAcrossTimeframes
                 Case Else
                     'COMMENT: we changed error to '... not handled'
@@ -487,17 +487,17 @@ Public Class CSignalWithStops
                     mtSettings.bNoClip = CBool(Value)
                 Case enuSignalProp.enuReal
                     mbRealSignal = CBool(Value)
-                Case enuGraphProp.enuChartZone
+                Case enuGraphProp.enuGraphPropChartZone
                     mtSettings.nChartZone = CInt(Value)
-                Case enuGraphProp.enuPeriodicity
+                Case enuGraphProp.enuGraphPropDataPeriod
                     mtSettings.nPeriodicity = CInt(Value)
-                Case enuGraphProp.enuCompression
+                Case enuGraphProp.enuGraphPropDataCompression
                     mtSettings.nCompression = Convert.ToInt16(Value)
-                Case enuGraphProp.enuTPExchange
+                Case enuGraphProp.enuGraphTPExchange
                     'COMMENT: Added with version 6.4, assignment to exchange makes list.
                     '         However, assigning an empty string leads to 'allow all'.
                     mtSettings.sTPExchange = CStr(Value)
-                Case enuGraphProp.enuShowXOverTimeframes
+                Case enuGraphProp.enuGraphPropShowAcrossAllTimeframes
                     'COMMENT: Added with version 6.4, if TRUE, then sticky
                     mtSettings.bShowAcrossTimeframes = CBool(Value)
                 Case Else
@@ -552,7 +552,7 @@ Public Class CSignalWithStops
             Dim sNativeStackTrace As String = String.Empty
 
             Try
-                Type = enuGraphType.enuSIGNALWITHSTOPS
+                Type = enuGraphType.enuGraphTypeSignal
 
                 Exit Property
 
@@ -703,17 +703,17 @@ Public Class CSignalWithStops
     Private Function GetChartArea(ByVal X As Single, ByVal Y As Single, ByVal bIncludeBorder As Boolean) As enuPCDChartZone
         Dim ii As enuPCDChartZone
 
-        ii = enuPCDChartZone.enuPCDScaleZone
+        ii = enuPCDChartZone.enuChartZonePriceScale
         If moPicture.WithinArea(ii, X, Y, bIncludeBorder) Then
             Return ii
         End If
 
-        ii = enuPCDChartZone.enuPCDRightAxisArea
+        ii = enuPCDChartZone.enuChartZonePriceScale
         If moPicture.WithinArea(ii, X, Y, bIncludeBorder) Then
             Return ii
         End If
 
-        For ii = enuPCDChartZone.enuPCDGraph0Area To enuPCDChartZone.enuPCDGraph15Area
+        For ii = enuPCDChartZone.enuChartZonePlot1 To enuPCDChartZone.enuChartZonePlot16
             If moPicture.WithinArea(ii, X, Y, bIncludeBorder) Then
                 Return ii
             End If
@@ -1908,8 +1908,8 @@ Public Class CSignalWithStops
             'set graphics state
             'COMMENT: Deleted - zero draws space between lines and relies on our scale, not VB's
             moPicture.DrawScale = 0
-            moPicture.LineStyle = enuLineStyle.enuPCDSolid
-            nNewDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeInvert, enuPCDDrawMode.enuPCDDrawModeCopyPen) '7
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
+            nNewDrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawNot, enuPCDDrawMode.enuDrawCopyPen) '7
             moPicture.DrawMode = nNewDrawMode
             moPicture.UseClip = Not mtSettings.bNoClip
             moPicture.LineWidth = 1
@@ -1922,7 +1922,7 @@ Public Class CSignalWithStops
             nBoxW = mfDevX3 - mfDevX2
             nBoxH = System.Math.Abs(mfDevY2 - mfDevY1)
             If mPlotArea = -1 Then
-                mPlotArea = enuPCDChartZone.enuPCDScaleZone
+                mPlotArea = enuPCDChartZone.enuChartZonePriceScale
             End If
 
             Call moPicture.GetScaleInfo(mPlotArea, False, fOX, fOY, Nothing, Nothing)
@@ -1954,7 +1954,7 @@ Public Class CSignalWithStops
                 End If
 
                 'draw scan line OK
-                If (mtSettings.nSignal = enuSignals.enuBUY Or mtSettings.nSignal = enuSignals.enuSELL) Then
+                If (mtSettings.nSignal = enuSignals.enuSignalsLong Or mtSettings.nSignal = enuSignals.enuSignalsShort) Then
                     lLineColor = 16777215
                 Else
                     lLineColor = GetLineColor(mtSettings.nSignal)
@@ -2025,8 +2025,8 @@ Public Class CSignalWithStops
 
             'check chart area
             mPlotArea = GetChartArea(x, y, False)
-            If mPlotArea <> enuPCDChartZone.enuPCDScaleZone Then
-                mPlotArea = enuPCDChartZone.enuPCDScaleZone
+            If mPlotArea <> enuPCDChartZone.enuChartZonePriceScale Then
+                mPlotArea = enuPCDChartZone.enuChartZonePriceScale
                 Exit Function
             End If
 
@@ -2050,7 +2050,7 @@ Public Class CSignalWithStops
             End If
 
             'Set mouse status
-            If (nButton And enuMouseButtons.enuLeftMask) <> 0 Then
+            If (nButton And enuMouseButtons.enuLeftButton) <> 0 Then
 
                 mfX1Orig = mfX1
                 mfY1Orig = mfY1
@@ -2248,7 +2248,7 @@ Public Class CSignalWithStops
 
             Dim frm As New frmSignalWithStopsSettings()
             frm.Initialize(Me, moPicture, CBlockStops.enumExitExecution.ENUSTOPMARKET, _
-                           enuCalculationType.enuOptimization, dtStops, dtParameters, dsData)
+                           enuCalculationType.enuCalculationTypeNetProfit, dtStops, dtParameters, dsData)
             Dim nResult As System.Windows.Forms.DialogResult = frm.ShowDialog()
 
             If nResult = Windows.Forms.DialogResult.OK Then
@@ -2297,8 +2297,8 @@ Public Class CSignalWithStops
                 Return True
             End If
 
-            If mtSettings.nPeriodicity = enuPeriodicity.enuPerUnknown Or
-               mtSettings.nPeriodicity = enuPeriodicity.enuPERINVALID Or
+            If mtSettings.nPeriodicity = enuPeriodicity.enuPeriodInvalid Or
+               mtSettings.nPeriodicity = enuPeriodicity.enuPeriodInvalid Or
                mtSettings.nCompression <= 0 Then
 
                 Return True
@@ -2354,7 +2354,7 @@ Public Class CSignalWithStops
 
             nType = oReader.ReadByte
 
-            If nType <> enuGraphType.enuSIGNALWITHSTOPS Then
+            If nType <> enuGraphType.enuGraphTypeSignal Then
                 Return False
             End If
 
@@ -2371,7 +2371,7 @@ Public Class CSignalWithStops
                 '-- prior to this version there was only one calculation method
                 Dim drStop As DataRow
                 For Each drStop In dtStops.Rows
-                    drStop("EntryCalcOption") = INSStops.enuEntryCalcOptions.LeadingEdgeOfGap
+                    drStop("EntryCalcOption") = INSStops.enuEntryCalcOptions.enuHighLow
                 Next
             End If
 
@@ -2410,7 +2410,7 @@ Public Class CSignalWithStops
             oWriter.Write(CInt(0))
 
             '-- write type
-            oWriter.Write(CByte(enuGraphType.enuSIGNALWITHSTOPS))
+            oWriter.Write(CByte(enuGraphType.enuGraphTypeSignal))
 
             '-- current version
             tSettings.nVersion = CURRENT_VERSION
@@ -2455,16 +2455,16 @@ Public Class CSignalWithStops
         nLineWidth = moPicture.LineWidth
 
         'set new state
-        moPicture.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuPCDDrawModeInvert, enuPCDDrawMode.enuPCDDrawModeCopyPen) '7
-        moPicture.LineStyle = enuLineStyle.enuPCDSolid
+        moPicture.DrawMode = IIf(mbMouseIn, enuPCDDrawMode.enuDrawNot, enuPCDDrawMode.enuDrawCopyPen) '7
+        moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
         moPicture.LineWidth = 1
         lOldColor = HighLightColor(moPicture.BackColor)
         moPicture.ForeColor = lOldColor
         moPicture.DrawScale = 0
 
-        moPicture.Line(enuPCDDrawStyle.enuPCDDrawStyleBox, mfDevX1 - BOX_DIM, mfDevY1 - BOX_DIM, mfDevX1 + BOX_DIM, mfDevY1 + BOX_DIM, lOldColor) 'Top
-        moPicture.Line(enuPCDDrawStyle.enuPCDDrawStyleBox, mfDevX2 - BOX_DIM, mfDevY2 - BOX_DIM, mfDevX2 + BOX_DIM, mfDevY2 + BOX_DIM, lOldColor) 'Left
-        moPicture.Line(enuPCDDrawStyle.enuPCDDrawStyleBox, mfDevX3 - BOX_DIM, mfDevY3 - BOX_DIM, mfDevX3 + BOX_DIM, mfDevY3 + BOX_DIM, lOldColor) 'Right
+        moPicture.Line(enuLineFlags.B, mfDevX1 - BOX_DIM, mfDevY1 - BOX_DIM, mfDevX1 + BOX_DIM, mfDevY1 + BOX_DIM, lOldColor) 'Top
+        moPicture.Line(enuLineFlags.B, mfDevX2 - BOX_DIM, mfDevY2 - BOX_DIM, mfDevX2 + BOX_DIM, mfDevY2 + BOX_DIM, lOldColor) 'Left
+        moPicture.Line(enuLineFlags.B, mfDevX3 - BOX_DIM, mfDevY3 - BOX_DIM, mfDevX3 + BOX_DIM, mfDevY3 + BOX_DIM, lOldColor) 'Right
 
         'restore old state
         moPicture.LineStyle = nLineStyle
@@ -2505,11 +2505,11 @@ Public Class CSignalWithStops
 
     Private Function GetFillColor(ByVal nSignal As enuSignals) As Integer
         Select Case nSignal
-            Case enuSignals.enuBUY  'Vivid green
+            Case enuSignals.enuSignalsLong  'Vivid green
                 Return RGB(0, 192, 0) Or &HFF000000
-            Case enuSignals.enuSELL 'Gold
-                Return moPicture.Palette(enuPCDPalette.enuPCDPaletteGold) Or &HFF000000
-            Case enuSignals.enuSuperBull, enuSignals.enuSuperBear
+            Case enuSignals.enuSignalsShort 'Gold
+                Return moPicture.Palette(enuPCDPalette.enuPalSigExit) Or &HFF000000
+            Case enuSignals.enuSignalsReinforcingLong, enuSignals.enuSignalsReinforcingShort
                 Return System.Drawing.Color.White.ToArgb  'this is not consistent with the octopus, but honoring what the original code did
         End Select
     End Function
@@ -2518,13 +2518,13 @@ Public Class CSignalWithStops
         Dim nColor As Integer
 
         Select Case nSignal
-            Case enuSignals.enuSuperBull    'Vivid green
-                Return moPicture.Palette(enuPCDPalette.enuPCDPaletteGreen) Or &HFF000000
-            Case enuSignals.enuSuperBear    'Gold
-                Return moPicture.Palette(enuPCDPalette.enuPCDPaletteGold) Or &HFF000000
-            Case enuSignals.enuBUY, enuSignals.enuSELL
-                Dim nAlpha As Integer = (moPicture.Palette(enuPCDPalette.enuPCDPaletteBlack) And &HFF000000)
-                Dim nValue As Integer = (moPicture.Palette(enuPCDPalette.enuPCDPaletteBlack) And &HFFFFFF)
+            Case enuSignals.enuSignalsReinforcingLong    'Vivid green
+                Return moPicture.Palette(enuPCDPalette.enuPalSigLong) Or &HFF000000
+            Case enuSignals.enuSignalsReinforcingShort    'Gold
+                Return moPicture.Palette(enuPCDPalette.enuPalSigExit) Or &HFF000000
+            Case enuSignals.enuSignalsLong, enuSignals.enuSignalsShort
+                Dim nAlpha As Integer = (moPicture.Palette(enuPCDPalette.enuPalBackground) And &HFF000000)
+                Dim nValue As Integer = (moPicture.Palette(enuPCDPalette.enuPalBackground) And &HFFFFFF)
 
                 nColor = ((Not nValue) And &HFFFFFF) Or nAlpha
                 Return nColor
@@ -2533,10 +2533,10 @@ Public Class CSignalWithStops
 
     Private Function GetVerticalLineColor(ByVal nSignal As enuSignals) As Integer
         Select Case nSignal
-            Case enuSignals.enuBUY, enuSignals.enuSuperBull   'Green
+            Case enuSignals.enuSignalsLong, enuSignals.enuSignalsReinforcingLong   'Green
                 Return RGB(0, 192, 0)
-            Case enuSignals.enuSELL, enuSignals.enuSuperBear    'Gold
-                Return moPicture.Palette(enuPCDPalette.enuPCDPaletteGold)
+            Case enuSignals.enuSignalsShort, enuSignals.enuSignalsReinforcingShort    'Gold
+                Return moPicture.Palette(enuPCDPalette.enuPalSigExit)
         End Select
     End Function
 
@@ -2582,7 +2582,7 @@ Public Class CSignalWithStops
     'RETURN: 1 for BUY and -1 for SELL
     'REMARKS: Buy/sell evaluation solely based on signal type
     Private Function SigSign(ByVal nSignal As enuSignals) As Single
-        SigSign = IIf((nSignal = enuSignals.enuBUY) Or (nSignal = enuSignals.enuSuperBull), 1, -1)
+        SigSign = IIf((nSignal = enuSignals.enuSignalsLong) Or (nSignal = enuSignals.enuSignalsReinforcingLong), 1, -1)
     End Function
 
     Private Function ConvertDateToTBO(ByVal dDate As Date) As Single
@@ -2654,12 +2654,12 @@ Public Class CSignalWithStops
 
         If moDP Is Nothing Then Exit Sub
 
-        If mtSettings.nSignal = enuSignals.enuBUY OrElse _
-           mtSettings.nSignal = enuSignals.enuSuperBull Then
+        If mtSettings.nSignal = enuSignals.enuSignalsLong OrElse _
+           mtSettings.nSignal = enuSignals.enuSignalsReinforcingLong Then
 
-            nSignal = enuSignals.enuBUY
+            nSignal = enuSignals.enuSignalsLong
         Else
-            nSignal = enuSignals.enuSELL
+            nSignal = enuSignals.enuSignalsShort
         End If
 
         'Find index of record at x coordinate
@@ -2672,7 +2672,7 @@ Public Class CSignalWithStops
         For Each oStopInfo In mcolStops.Values
             If oStopInfo.bEnabled Then
                 SetStopParams(oStopInfo.oStop, oStopInfo.afDefParam)
-                Call oStopInfo.oStop.CalculateExit(nSignal = enuSignals.enuBUY, CType(moDP, CNSDPBase), _
+                Call oStopInfo.oStop.CalculateExit(nSignal = enuSignals.enuSignalsLong, CType(moDP, CNSDPBase), _
                                                    New VTIndi110.CIndicatorLib(), nRec + 1, CType(moDP, CNSDPBase).Close(nRec), False, _
                                                    Nothing, Nothing, tExitInfo)
                 If tExitInfo.nExitBar >= CType(moDP, CNSDPBase).NumRec Then _
@@ -2689,7 +2689,7 @@ Public Class CSignalWithStops
                 oStopInfo.oSignals = New CSignals
                 If tExitInfo.nExitBar >= nRec Then
                     Call CType(oStopInfo.oSignals, CSignalsBase).AddSignal(nSignal, CType(moDP, CNSDPBase).Close(nRec), nRec)
-                    Call CType(oStopInfo.oSignals, CSignalsBase).AddSignal(enuSignals.enuEXIT, tExitInfo.nExitBar)
+                    Call CType(oStopInfo.oSignals, CSignalsBase).AddSignal(enuSignals.enuSignalsExit, tExitInfo.nExitBar)
                 End If
             End If
         Next
@@ -2731,7 +2731,7 @@ Public Class CSignalWithStops
                             CType(moDP, CNSDPBase).Compression, _
                             "", _
                             "CSignalWithStops", _
-                            enuPlotType.enuIPT_ANYBARINDEPENDENTPLOT, _
+                            enuPlotType.enuPlotTypeStops, _
                             "CSignalWithStops", _
                             Me)
                 moPlot.Terminate(False)
@@ -2740,7 +2740,7 @@ Public Class CSignalWithStops
                     CType(moDP, CNSDPBase).Periodicity, _
                     CType(moDP, CNSDPBase).Compression, _
                     "", _
-                enuPlotType.enuIPT_ANYBARINDEPENDENTPLOT, CType(-1, enuPCDChartZone))
+                enuPlotType.enuPlotTypeStops, CType(-1, enuPCDChartZone))
                 moPlot.Name = "CSignalWithStops"
             Else
                 moPlot.Terminate(True)
@@ -3177,7 +3177,7 @@ Public Class CSignalWithStops
                 'COMMENT: This must be enumNotifyPriority.enumNotifyPriority_GRAPHMANAGER
                 '         so that the menu list is updated prior to this being called
 
-                Return enumNotifyPriority.enumNotifyPriority_GRAPHMANAGER
+                Return enumNotifyPriority.enuHighest2
 
             Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackTrace)
                 LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStackTrace, False)

@@ -9,9 +9,7 @@ Imports ZenveLor
 ''' Seven parallel stores share one index: stop i lives at slot i of each array and at item i of
 ''' mcolStopParams, with mnNumStops giving the count.
 ''' </summary>
-<Guid("777BCBDA-0168-4F57-86C6-69A942BA8365"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("777BCBDA-0168-4F57-86C6-69A942BA8365", _
+<ComClass("777BCBDA-0168-4F57-86C6-69A942BA8365", _
 "8A8312A1-38A4-46E2-88B6-005E5240DF6C")> _
 Public Class CStopInfo
     Inherits ZenveLor.CStopInfoBase
@@ -118,7 +116,7 @@ Public Class CStopInfo
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Name(ByVal nStop As Integer) As String
+    Public ReadOnly Property Name(ByVal nStop As Integer) As String
         Get
             Dim sSource As String = String.Empty
             ' When an out-of-range nStop is caught and logged, the getter returns this default

@@ -1,5 +1,5 @@
 Imports System.IO
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Windows.Forms
 Imports ZenveLor
 Imports VTConsensusMatrixSolver110
@@ -302,7 +302,7 @@ Public Class CStrategyMain
         Try
             Dim sError As String
 
-            If Not CIDE.GetInstance.Compile(enuVBACompileProject.enuVBACPStrategy, sStrategy, False, False, False, bForce, SettingsDate, sError) Then
+            If Not CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, sStrategy, False, False, False, bForce, SettingsDate, sError) Then
                 MsgBox(TL("Compile error: ") & vbNewLine & sError, MsgBoxStyle.Exclamation, TL("Compile errors in strategy: '%1'", sStrategy))
                 Return False
             End If
@@ -656,18 +656,18 @@ Public Class CStrategyMain
 
             Try
                 Dim aoTrees As SortedList
-                Dim nMinType As enuAITrain = enuAITrain.enuAITCannotBeTrained
+                Dim nMinType As enuAITrain = enuAITrain.enuAITrainNone
 
                 aoTrees = moTree.GetTreeCollection
 
                 With aoTrees
                     For iTrees As Integer = 0 To .Count - 1
                         With DirectCast(.GetByIndex(iTrees), CVotingTree)
-                            If .moBlock.Trainable = enuAITrain.enuAITTrainStatic Then
-                                Return enuAITrain.enuAITTrainStatic
+                            If .moBlock.Trainable = enuAITrain.enuAITrainFull Then
+                                Return enuAITrain.enuAITrainFull
 
-                            ElseIf .moBlock.Trainable = enuAITrain.enuAITrainDynamically Then
-                                nMinType = enuAITrain.enuAITrainDynamically
+                            ElseIf .moBlock.Trainable = enuAITrain.enuAITrainResumeTraining Then
+                                nMinType = enuAITrain.enuAITrainResumeTraining
 
                             End If
                         End With
@@ -983,7 +983,7 @@ Public Class CStrategyMain
                         End If
                     Next
 
-                    goIDE.Compile(enuVBACompileProject.enuVBACPStrategy, sNewFileName, False, False, False, False, Now, "")
+                    goIDE.Compile(enuVBACompileProject.enuCompileStrategies, sNewFileName, False, False, False, False, Now, "")
 
                 Else 'load hores, save old tree
                     moTree = oNewStartegyTree
@@ -1555,7 +1555,7 @@ Public Class CStrategyMain
             End If
 
             ' Ticks are counted only for normal passes, not for training or test passes.
-            If tSettings.nPass = enuNeuralNetworkPass.NS_NNP_NONE Then
+            If tSettings.nPass = enuNeuralNetworkPass.enuAnalyze Then
                 ' Increment tick count
                 oSignals.TickCount(nPeriodicity, nCompression) = oSignals.TickCount(nPeriodicity, nCompression) + 1
             End If
@@ -1668,7 +1668,7 @@ Public Class CStrategyMain
             Dim sNativeInfo As String = String.Empty
 
             Try
-                Return enumNotifyPriority.enumNPNormal
+                Return enumNotifyPriority.enuMedium
 
             Catch exc As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -1908,7 +1908,7 @@ Public Class CStrategyMain
                 If nSigCount > 0 Then
                     ' Find previous ( at/before actual) signal
                     For lSignalCnt = nSigCount - 1 To 0 Step -1
-                        If PureSigSign(alVSignals(lSignalCnt)) <> enuSigSign.enuSSNone Then
+                        If PureSigSign(alVSignals(lSignalCnt)) <> enuSigSign.enuNone Then
                             nPreviousSignal = anVSignalMap(lSignalCnt)
                             Exit For
 
@@ -1991,7 +1991,7 @@ Public Class CStrategyMain
 
                         With VelnoMex.CProfile.GetPeriod(tParams.nPeriodicity, tParams.nCompression)
 
-                            If tParams.nPeriodicity <= enuPeriodicity.enuPeriodicityD1 Then
+                            If tParams.nPeriodicity <= enuPeriodicity.enuPeriodDaily Then
                                 goProcess.ProcessMajor = TL("%1: %2 - Running analysis at %3...", tParams.oDP.Symbol, .ShortDescriptionTL, tParams.tSettings.dBTEndDate.ToString)
                             Else
                                 goProcess.ProcessMajor = TL("%1: Running analysis at %2...", tParams.oDP.Symbol, tParams.tSettings.dBTEndDate.ToShortDateString)
@@ -2090,10 +2090,10 @@ Public Class CStrategyMain
         ' AI training or calculated symbol data
         ' -----------------------------------------
 
-        If tParams.tSettings.nPass = enuNeuralNetworkPass.NS_NNP_TEST_SAMPLE Or _
-           tParams.tSettings.nPass = enuNeuralNetworkPass.NS_NNP_WALK_FORWARD Or _
-           tParams.tSettings.nPass = enuNeuralNetworkPass.NS_NNP_FUTURE Or _
-           tParams.tSettings.nPass = enuNeuralNetworkPass.NS_NNP_TRAIN Then
+        If tParams.tSettings.nPass = enuNeuralNetworkPass.enuCollectDataInitialize Or _
+           tParams.tSettings.nPass = enuNeuralNetworkPass.enuCollectData Or _
+           tParams.tSettings.nPass = enuNeuralNetworkPass.enuCollectDataFinalize Or _
+           tParams.tSettings.nPass = enuNeuralNetworkPass.enuTrain Then
 
             ' First analyze all children
             For i = 0 To oTree.maoTree.Length - 1
@@ -2104,7 +2104,7 @@ Public Class CStrategyMain
             Next i
 
             ' Train block
-            If oTree.moBlock.Trainable <> enuAITrain.enuAITCannotBeTrained Then
+            If oTree.moBlock.Trainable <> enuAITrain.enuAITrainNone Then
                 oTree.moBlock.Analyze(Nothing, tParams.nPeriodicity, tParams.nCompression, _
                                       tParams.nStartRec, tParams.nNumRec, tParams.bOptimize, _
                                       tParams.tSettings, tParams.oSymbol, Nothing, Nothing, anScoreLong, anScoreShort)
@@ -2213,7 +2213,7 @@ Public Class CStrategyMain
         If TypeOf oTree.moBlock Is CBlockClassicConfirmation Then
             ' For dynamic-backtest confirmation, children with a higher timeframe are first
             ' analyzed again on data aligned to each voted signal's date.
-            If CType(oTree.moBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuHTDynamicBacktest Then
+            If CType(oTree.moBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
                 PrepareAlignedDPs(oTree, tParams, tParams.oDP, tParams.nPeriodicity, tParams.nCompression, oSignals)
             End If
         End If
@@ -2311,7 +2311,7 @@ Public Class CStrategyMain
         If nVSignals = 0 Then Exit Sub
 
         For i = 0 To nVSignals - 1
-            If SigSign(alVSignals(i)) <> enuSigSign.enuSSNone Then
+            If SigSign(alVSignals(i)) <> enuSigSign.enuNone Then
                 CreateAlignedDPs(oTree.maoTree(nStartTFChildIx), _
                                          tParams, _
                                          oDP, _
@@ -2571,9 +2571,9 @@ Public Class CStrategyMain
         Dim bPreventCheating As Boolean = False
 
         If TypeOf oBlock Is CBlockClassicConfirmation Then
-            If CType(oBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuHTDynamicBacktest Then
+            If CType(oBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then
                 bPreventCheating = True
-            ElseIf CType(oBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuHTAlignDown Then
+            ElseIf CType(oBlock, CBlockClassicConfirmation).HigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign Then
                 bPreventCheating = True
             End If
         End If

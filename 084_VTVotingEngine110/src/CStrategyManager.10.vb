@@ -67,7 +67,7 @@ Partial Public Class CStrategyManager
         Get
             Dim sFunction As String = String.Empty
             Try
-                VBAScriptNotifyPriority = enumNotifyPriority.High
+                VBAScriptNotifyPriority = enumNotifyPriority.enuHighest2
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFunction)
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbNewLine & vbNewLine & _
@@ -225,7 +225,7 @@ Partial Public Class CStrategyManager
 
     Friend Shared Sub DeleteScriptsOfThisBlock(ByVal sStrategy As String, ByVal sNameRoot As String)
 
-        Dim asFilePaths() As String = CIDE.GetScriptFilesForProject(enuVBACompileProject.enuBlockEngine, sStrategy)
+        Dim asFilePaths() As String = CIDE.GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, sStrategy)
         Dim asFileParts() As String
 
         For i As Integer = 0 To asFilePaths.Length - 1

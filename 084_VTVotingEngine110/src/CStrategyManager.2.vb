@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.InteropServices
 Imports ZenveLor
 Imports VelnoMex
@@ -254,11 +254,11 @@ Partial Public Class CStrategyManager
             If CStrategyMain.HasStrategyInfo(oIni) = False Then
 
                 Dim oDBStrategy As dao.Database
-                Dim oCMStrategy As System.Data.OleDb.OleDbConnection
+                Dim oCMStrategy As OleDb.OleDbConnection
                 oDBStrategy = goDBEngine().OpenDatabase(sStrategyPath, False, False)
                 ' Mode=Share Deny None lets this OLE DB connection open the same file that DAO
                 ' already holds open through oDBStrategy.
-                oCMStrategy = New System.Data.OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" + oDBStrategy.Name)
+                oCMStrategy = New OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" + oDBStrategy.Name)
                 oCMStrategy.Open()
 
                 oStrategy = New CStrategyMain

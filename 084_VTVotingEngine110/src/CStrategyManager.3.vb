@@ -7,7 +7,7 @@ Imports VelnoMex.modUtilityMain
 Imports VTReportingEngine110
 Imports VTReportingEngine110.modReportingMain
 Imports System.IO
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.InteropServices
 Imports VelnoMex
 Imports dao
@@ -57,7 +57,7 @@ Partial Public Class CStrategyManager
     End Try
   End Sub
 
-  Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer
+  Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer Implements IStrategyManager.GetStrategyNames
     Dim sMsg As String = String.Empty
     Dim lReturn As Integer
     Dim oStrategy As CStrategyMain

@@ -10,7 +10,7 @@ Imports VelnoMex.modString
 Imports VelnoMex.modText
 Imports VelnoMex.modUtilityMain
 Imports VTVBA110.modVBA
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.IO
 Imports System.Runtime.InteropServices
 
@@ -199,7 +199,7 @@ Partial Public Class CStrategyManager
 		Dim sNativeInfo As String = String.Empty
 
 		Try
-			VTVBA110.CIDE.DeleteProjectScripts(ZenveLor.enuVBACompileProject.CTS_STRATEGY, sStrategy)
+			VTVBA110.CIDE.DeleteProjectScripts(ZenveLor.enuVBACompileProject.enuCompileStrategies, sStrategy)
 			CleanStrategyScripts = True
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -302,7 +302,7 @@ Partial Public Class CStrategyManager
 			With tPeriod
 				' With no stored entry, only Daily is enabled. For example, with Daily, Weekly and
 				' a 60-minute period and nothing saved, this returns 1 and fills Daily only.
-				bDefault = (.Periodicity = ZenveLor.enuPeriodicity.Daily)
+				bDefault = (.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily)
 				bEnable = GetTimeFrameEnabled(sStrategy, .Description, bDefault)
 				If bEnable Then
 					anPeriodicity(i) = .Periodicity
@@ -486,7 +486,7 @@ Partial Public Class CStrategyManager
 			tPeriod = VelnoMex.CProfile.GetPeriod(nPeriodicity, nCompression)
 
 			If Not bSkip Then
-				bDefault = (tPeriod.Periodicity = ZenveLor.enuPeriodicity.Daily)
+				bDefault = (tPeriod.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily)
 			End If
 			' ALL defaults to False here, so a strategy without an ALL entry depends on its
 			' per-period entry.

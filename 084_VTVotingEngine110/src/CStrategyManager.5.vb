@@ -20,7 +20,7 @@ Partial Public Class CStrategyManager : Inherits CStrategyBlockBase : Implements
          bFloatingTestPeriod = goProfileIni.LoadData("Time Periods", "FloatingBacktest", True)
          nBackTestPeriod = goProfileIni.LoadData("Time Periods", "LenBT", 250)
          nForwardTestPeriod = goProfileIni.LoadData("Time Periods", "LenFT", 0)
-         Periodicity = goProfileIni.LoadData("Time Periods", "UpdatePeriodicity", CInt(enuPeriodicity.Daily))
+         Periodicity = goProfileIni.LoadData("Time Periods", "UpdatePeriodicity", CInt(enuPeriodicity.enuPeriodDaily))
          Compression = CShort(goProfileIni.LoadData("Time Periods", "UpdateCompression", 1))
          ' A new CPeriod is always built, replacing whatever object the caller passed in.
          oFixedPeriod = New CPeriod(Periodicity, Compression)
@@ -28,7 +28,7 @@ Partial Public Class CStrategyManager : Inherits CStrategyBlockBase : Implements
          ' dates are saved.
          dFixedStartDate = goProfileIni.LoadData("Time Periods", "FixedStartDate", Now)
          dFixedEndDate = goProfileIni.LoadData("Time Periods", "FixedEndDate", Now)
-         nProfitPerShare = goProfileIni.LoadData("Profit Calculation", "CalculationMethod", enuCalculationMethod.Shares)
+         nProfitPerShare = goProfileIni.LoadData("Profit Calculation", "CalculationMethod", enuCalculationMethod.enuCalculationMethodNet)
          fSlippage = goProfileIni.LoadData("Profit Calculation", "Slippage", 0.02F)
          fEntryCommission = goProfileIni.LoadData("Profit Calculation", "EntryCommission", 0.01F)
          fExitCommission = goProfileIni.LoadData("Profit Calculation", "ExitCommission", 0.01F)
@@ -404,10 +404,10 @@ Partial Public Class CStrategyManager : Inherits CStrategyBlockBase : Implements
             ' NOT_TRAINABLE.
             eRes = 0
             For Each oStrategy As CStrategyMain In mcolStrategies.Values
-               If oStrategy.Trainable = enuAITrain.TRAINABLE Then
-                  Return enuAITrain.TRAINABLE
-               ElseIf oStrategy.Trainable = enuAITrain.NOT_TRAINABLE Then
-                  eRes = enuAITrain.NOT_TRAINABLE
+               If oStrategy.Trainable = enuAITrain.enuAITrainFull Then
+                  Return enuAITrain.enuAITrainFull
+               ElseIf oStrategy.Trainable = enuAITrain.enuAITrainNone Then
+                  eRes = enuAITrain.enuAITrainNone
                End If
             Next
             Return eRes
@@ -433,7 +433,7 @@ Partial Public Class CStrategyManager : Inherits CStrategyBlockBase : Implements
       End Get
    End Property
 
-   Public Overrides ReadOnly Property SettingsDate() As Date
+   Public Overrides ReadOnly Property SettingsDate() As Date Implements IStrategyManager.SettingsDate
       Get
          Const PROCEDURE_NAME As String = "SettingsDate"
          Dim sDiagnosticString As String = vbNullString

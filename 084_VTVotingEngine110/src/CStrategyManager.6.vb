@@ -44,7 +44,7 @@ Partial Public Class CStrategyManager
     ByVal sResultsPath As String, _
     ByVal sStrategyPassWord As String, _
     ByVal oDB As DAO.Database, _
-    ByVal oADOConn As System.Data.OleDb.OleDbConnection _
+    ByVal oADOConn As OleDb.OleDbConnection _
     )
 
         Dim sNativeStackTrace As String = String.Empty
@@ -410,7 +410,7 @@ Partial Public Class CStrategyManager
         Try
 
             ' Only calendar diary plots are drawn; any other plot type does nothing.
-            If oPlot.PlotType = enuPlotType.CalendarDiary Then
+            If oPlot.PlotType = enuPlotType.enuPlotTypeTradePlans Then
                 goWorld.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
 
                 'base class, use all symbols

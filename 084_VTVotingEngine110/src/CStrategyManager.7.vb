@@ -41,7 +41,7 @@ Partial Public Class CStrategyManager
     ''' Analyze a strategy block and update the analysis settings.
     ''' </summary>
     ''' -----------------------------------------------------------------------------
-    Public Overloads Sub Analyze(ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByRef oSignals As CVotingSignalsBase, ByRef oSignalsDSS As CVotingSignalsBase)
+    Public Overloads Sub Analyze(ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByRef oSignals As CVotingSignalsBase, ByRef oSignalsDSS As CVotingSignalsBase) Implements IStrategyManager.Analyze
         Dim sCrashReport As String = String.Empty
 
         Dim anLongScore() As Short, anShortScore() As Short
@@ -85,10 +85,10 @@ Partial Public Class CStrategyManager
                 ' In the optimisation and selection passes every active strategy runs whatever
                 ' its timeframe, and the combining, voting and statistics steps further down
                 ' are skipped.
-                bUnlimited = tSettings.nPass = enuNeuralNetworkPass.mOptimize Or _
-                                tSettings.nPass = enuNeuralNetworkPass.mOptimize_Test Or _
-                                tSettings.nPass = enuNeuralNetworkPass.mSelectionCombinations Or _
-                                tSettings.nPass = enuNeuralNetworkPass.SelectSignals
+                bUnlimited = tSettings.nPass = enuNeuralNetworkPass.enuCollectDataInitialize Or _
+                                tSettings.nPass = enuNeuralNetworkPass.enuCollectData Or _
+                                tSettings.nPass = enuNeuralNetworkPass.enuCollectDataFinalize Or _
+                                tSettings.nPass = enuNeuralNetworkPass.enuTrain
 
                 ' Sized for every strategy, but only the first lNumRun entries are filled.
                 ReDim asStrategyRunList(mcolStrategies.Count - 1)
@@ -102,13 +102,13 @@ Partial Public Class CStrategyManager
 
                     Select Case tSettings.nAnalyzedStrategies
 
-                        Case enuAnalyzedStrategies.None
+                        Case enuAnalyzedStrategies.enuNone
                             bIsActive = False
 
-                        Case enuAnalyzedStrategies.All
+                        Case enuAnalyzedStrategies.enuAll
                             bIsActive = True
 
-                        Case enuAnalyzedStrategies.Selected
+                        Case enuAnalyzedStrategies.enuSpecified
                             bIsActive = False
 
                             ' Strategies are matched to the selection by UniqueID, ignoring
@@ -413,10 +413,10 @@ Partial Public Class CStrategyManager
 
             oSignals.ChildSignals(nStrategyIndex) = aoStrategyRun(nStrategyIndex).moSignals
 
-            If CType(aoStrategyRun(nStrategyIndex).moSignals, CVoteLineBase).NumVotedSignals(nPeriodicity, nCompression) > 0 Then
+            If CType(aoStrategyRun(nStrategyIndex).moSignals, CVotingSignals).NumVotedSignals(nPeriodicity, nCompression) > 0 Then
 
                 aoStrategyRun(nStrategyIndex).moSignals.VotedSignalsRange(nPeriodicity, nCompression, nStartRec, nNumRec, aalStrategySig(nSlot), aanStrategyLongScore(nSlot), aanStrategyShortScore(nSlot))
-                CType(aoStrategyRun(nStrategyIndex).moSignals, CVoteLineBase).GetOrders(nPeriodicity, nCompression, aaoStrategyOrders(nSlot))
+                CType(aoStrategyRun(nStrategyIndex).moSignals, CVotingSignals).GetOrders(nPeriodicity, nCompression, aaoStrategyOrders(nSlot))
                 aoStrategies(nSlot) = aoStrategyRun(nStrategyIndex).moStrategy
                 colStrategyIndex.Add(aoStrategyRun(nStrategyIndex).moSignals.UniqueID, nSlot)
                 nSlot += 1
@@ -436,7 +436,7 @@ Partial Public Class CStrategyManager
 
         ' alSigRec receives the record of each voted signal, in the same order as the sources
         ' read below.
-        nNumSigRec = CType(oSignals, CVoteLineBase).VotedSignals(nPeriodicity, nCompression, Nothing, alSigRec, Nothing, Nothing)
+        nNumSigRec = CType(oSignals, CVotingSignals).VotedSignals(nPeriodicity, nCompression, Nothing, alSigRec, Nothing, Nothing)
 
         If nNumSigRec = 0 Then Return False
 
@@ -488,7 +488,7 @@ Partial Public Class CStrategyManager
                     ' strictly higher, and a value of 0 or less on either side skips the test.
                     If Not mbExitOnReversingSignals AndAlso Not bMechanicalExits Then
 
-                        oCalcs = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.AdvisorVoteIndicators2, enuTerm.x1, afPriceScaling)
+                        oCalcs = CType(oDP, COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermShort, afPriceScaling)
                         nVotePriority = Math.Max(oCalcs.IntegerData(0, oOrderLast.nSigEntryRec), oCalcs.IntegerData(1, oOrderLast.nSigEntryRec))
 
                         If nNumOrders > 0 Then
@@ -646,7 +646,7 @@ Partial Public Class CStrategyManager
         If Not oStrategyToStopOn Is Nothing Then
             oVoteOrders = oStrategyToStopOn.GetClassicOTVotingBlock
             If Not oVoteOrders Is Nothing Then
-                CType(oSignals, CVoteLineBase).VotedStatistics(oDP.Periodicity, oDP.Compression, tVotedStats)
+                CType(oSignals, CVotingSignals).VotedStatistics(oDP.Periodicity, oDP.Compression, tVotedStats)
                 tVotedStats.nAdvCutoff = CShort(oVoteOrders.AdvisorCutOff)
                 oSignals.SetVotedStatistics(oDP.Periodicity, oDP.Compression, tVotedStats)
             End If

@@ -214,7 +214,7 @@ Partial Public Class CStrategyManager
             Next
 
             'ugly code that attempts to fix an ugly situation, strategy process must be improved
-            If .nExitExecution <> ENUM_STRATEGY_EXECTYPE.EXECUTE_SKIP Then
+            If .nExitExecution <> 0 Then
                 If .nSigExitRec > nRec2 Then
                     nNumDstRec = nNumDstRec + 1
                     nRec2 = .nSigExitRec

@@ -72,7 +72,7 @@ Partial Public Class CStrategyManager
 
             ' Only forex and currency-index symbols get the current culture's currency symbol in
             ' front of prices and values. All other symbols show bare numbers.
-            If oSignals.SymbolType = enuSymbolType.Forex Or oSignals.SymbolType = enuSymbolType.CurrencyIndex Then
+            If oSignals.SymbolType = enuSymbolType.enuSymbolTypeForex Or oSignals.SymbolType = enuSymbolType.enuSymbolTypeIndex Then
                 lDispSym = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
             Else
                 lDispSym = ""
@@ -122,7 +122,7 @@ Partial Public Class CStrategyManager
                                 ' current-stop bit. The body runs at least once, and
                                 ' lVoteStopFlags stays 0 if no such record is found.
                                 Do
-                                    If (CLng(alVoteExitRecs.GetValue(k)) And enuStopTypes.CurrentStops) <> 0 Then
+                                    If (CLng(alVoteExitRecs.GetValue(k)) And modSignals.SIG_EXIT_MASK) <> 0 Then
                                         lVoteStopFlags = CLng(alVoteExitRecs.GetValue(k))
                                     End If
                                     k = k - 1
@@ -157,7 +157,7 @@ Partial Public Class CStrategyManager
                 If blnMultiplePositions Then
                     For i = 0 To oEntryOrder.aoOrderTradePlan.Length - 1
                         If Not oEntryOrder.aoOrderTradePlan(i).oTradeOnSymbolX Is Nothing Then
-                            If oEntryOrder.aoOrderTradePlan(i).oTradeOnSymbolX.nSymbolType = enuSymbolType.Cash Then
+                            If oEntryOrder.aoOrderTradePlan(i).oTradeOnSymbolX.nSymbolType = enuSymbolType.enuCashEq Then
                                 bIsCashTrade = True
                                 Exit For
                             End If
@@ -165,7 +165,7 @@ Partial Public Class CStrategyManager
                     Next i
                     ' On-open entries, and plans whose first condition contains the closing-order
                     ' text (case-insensitive), show the signal bar's date rather than a fill date.
-                    If oEntryOrder.nEntryExecution = enuEntryExecution.OnOpen OrElse InStr(oEntryOrder.aoOrderTradePlan(0).sCondition, COrderUtils.OrderTypeToString(IOrder.enuOrderType.ClosingOrder), CompareMethod.Text) > 0 Then bDoNotFill = True
+                    If oEntryOrder.nEntryExecution = CBlockStops.enumEntryExecution.enuMarketOnOpen OrElse InStr(oEntryOrder.aoOrderTradePlan(0).sCondition, COrderUtils.OrderTypeToString(IOrder.enuOrderType.enuMarketClose), CompareMethod.Text) > 0 Then bDoNotFill = True
                 End If
 
                 ' The sLongSignal pair always holds the entry section and the sShortSignal pair
@@ -173,12 +173,12 @@ Partial Public Class CStrategyManager
                 ' holds labels and the second holds values, one line each, so every label line
                 ' added must be matched by exactly one value line.
                 If oEntryOrder.bLong = True Then
-                    nSign = enuSigSign.dgLong
+                    nSign = enuSigSign.enuLong
                     sLongSignal = "LONG SIGNAL: " & vbCrLf
                     sLongSignal2 = oDP.Symbol & vbCrLf
 
                 Else
-                    nSign = enuSigSign.dgShort
+                    nSign = enuSigSign.enuShort
                     sLongSignal = "SHORT SIGNAL: " & vbCrLf
                     sLongSignal2 = oDP.Symbol & vbCrLf
 
@@ -265,13 +265,13 @@ Partial Public Class CStrategyManager
 
                     For i = 0 To oExitOrder.aoOrderTradePlan.Length - 1
                         If Not oExitOrder.aoOrderTradePlan(i).oTradeOnSymbolX Is Nothing Then
-                            If oExitOrder.aoOrderTradePlan(i).oTradeOnSymbolX.nSymbolType = enuSymbolType.Cash Then
+                            If oExitOrder.aoOrderTradePlan(i).oTradeOnSymbolX.nSymbolType = enuSymbolType.enuCashEq Then
                                 bIsCashTrade = True
                                 Exit For
                             End If
                         End If
                     Next i
-                    If oExitOrder.nEntryExecution = enuEntryExecution.OnOpen OrElse InStr(oExitOrder.aoOrderTradePlan(0).sCondition, COrderUtils.OrderTypeToString(IOrder.enuOrderType.ClosingOrder), CompareMethod.Text) > 0 Then bDoNotFill = True
+                    If oExitOrder.nEntryExecution = CBlockStops.enumEntryExecution.enuMarketOnOpen OrElse InStr(oExitOrder.aoOrderTradePlan(0).sCondition, COrderUtils.OrderTypeToString(IOrder.enuOrderType.enuMarketClose), CompareMethod.Text) > 0 Then bDoNotFill = True
 
                     If oExitOrder.bLong = True Then
                         sShortSignal = "LONG SIGNAL: " & vbCrLf
@@ -339,7 +339,7 @@ Partial Public Class CStrategyManager
                     ' The status counts as currently trading only when every CurrentStops bit is
                     ' set, while the search above accepts any one bit. Otherwise the exit date,
                     ' price and stop name are reported.
-                    If (lVoteStopFlags And enuStopTypes.CurrentStops) = enuStopTypes.CurrentStops Then
+                    If (lVoteStopFlags And modSignals.SIG_EXIT_MASK) = modSignals.SIG_EXIT_MASK Then
                         sShortSignal = sShortSignal & "Status:" & vbCrLf
                         sShortSignal2 = sShortSignal2 & "Currently trading." & vbCrLf
 
@@ -383,7 +383,7 @@ Partial Public Class CStrategyManager
                     End If
                     ' This prefix joins the next label, which then reads "Current Margin:" or
                     ' "Current Gain:"/"Current Loss:".
-                    If (lVoteStopFlags And enuStopTypes.CurrentStops) = enuStopTypes.CurrentStops Then
+                    If (lVoteStopFlags And modSignals.SIG_EXIT_MASK) = modSignals.SIG_EXIT_MASK Then
                         sShortSignal = sShortSignal & "Current "
                     End If
                     If bIsCashTrade Then
@@ -543,7 +543,7 @@ Partial Public Class CStrategyManager
     ''' The index is a position in key order. An index out of range makes SortedList throw, and a
     ''' handled exception leaves the result Nothing.
     ''' </summary>
-    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
+    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod Implements IStrategyManager.Period
         Get
             Dim sError As String = ""
             Try
@@ -554,7 +554,7 @@ Partial Public Class CStrategyManager
             End Try
         End Get
     End Property
-    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod Implements IStrategyManager.Period
         Get
             Dim sError As String = ""
             Try

@@ -152,7 +152,7 @@ Partial Public Class CStrategyManager
 
     End Function
 
-    Public Function AddStrategy(ByVal sPath As String, ByVal oDB As dao.Database, ByVal oADOConn As System.Data.OleDb.OleDbConnection) As CStrategyMain
+    Public Function AddStrategy(ByVal sPath As String, ByVal oDB As dao.Database, ByVal oADOConn As OleDb.OleDbConnection) As CStrategyMain
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -213,7 +213,7 @@ Partial Public Class CStrategyManager
                 ' Scripts are deleted by UniqueID, while the profile entry below is keyed by the
                 ' file name without extension. For example, "...\Strategies\Trend.ots" gives
                 ' "Trend".
-                DeleteProjectScripts(ZenveLor.enuVBACompileProject.CompileProjectStrategy, sStrategyID)
+                DeleteProjectScripts(ZenveLor.enuVBACompileProject.enuCompileStrategies, sStrategyID)
                 DisableStrategy(System.IO.Path.GetFileNameWithoutExtension(sPath))
 
                 ' Stamping the settings date marks the strategy set as changed.

@@ -75,11 +75,11 @@ Public Class CTesting
          frmStrategyMain.GetBlockSignal(oDP, oSignals, nRec, nBlkLong, nBlkShort)
 
 
-         If Not nBlkLong = enuSignals.NoSignal And Not nBlkShort = enuSignals.NoSignal Then
+         If Not nBlkLong = enuSignals.enuSignalsNone And Not nBlkShort = enuSignals.enuSignalsNone Then
             lNumFailed = lNumFailed + 1
             Throw New Exception("A strategy block cannot have a long and a short at the same record.")
          Else
-            If Not nBlkLong = nSidSig Or Not nBlkShort = enuSignals.NoSignal Then
+            If Not nBlkLong = nSidSig Or Not nBlkShort = enuSignals.enuSignalsNone Then
                lNumFailed = lNumFailed + 1
             End If
          End If
@@ -365,16 +365,16 @@ Public Class CTesting
          ' Runs only when Name equals one of these full type names, ignoring case.
          ' TestStrategyBlocks leaves both types out.
          If StrComp(oStrat.Name, "VTVotingEngine110.CStrategyMain", CompareMethod.Text) = 0 Or StrComp(oStrat.Name, "VTVotingEngine110.CStrategyManager", CompareMethod.Text) = 0 Then
-            oDP = CType(oDP, CNSDPBase).GetDPEx("ZZZ", "US", "NYSE", enuSymbolType.Stock, enuPeriodicity.Daily, 1)
+            oDP = CType(oDP, CNSDPBase).GetDPEx("ZZZ", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1)
             ' Backtest of 250 bars ending ten days ago, on daily data with compression 1.
             tAnalyze.dBTEndDate = Now.AddDays(-10)
             tAnalyze.nLenBT = 250
             tAnalyze.dMarketDate = Now
             tAnalyze.dStatsDate = Now
-            tAnalyze.nPass = enuNeuralNetworkPass.None
+            tAnalyze.nPass = enuNeuralNetworkPass.enuAnalyze
             oSignals = Nothing
             oStrat.LoadSettings(sPath, sPath, AppPath() & "\Results\default.otr", "")
-            oStrat.Analyze(oDP, enuPeriodicity.Daily, 1, 0, 0, False, tAnalyze, Nothing, Nothing, oSignals, aiSignalComp, aiSignalStrength)
+            oStrat.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, 0, False, tAnalyze, Nothing, Nothing, oSignals, aiSignalComp, aiSignalStrength)
             If oSignals Is Nothing Then
                lNumFailed += 1
                Err.Raise(STRAT_PROGID, "TestBasicStrategyCalls: " & oStrat.GetType.ToString, "oStrategy.Analyze did not return a signals object!")
@@ -613,16 +613,16 @@ Public Class CTesting
       Dim bUnAssignedValue As Boolean
       Dim bAssignedValue As Boolean
       Dim bReadValue As Boolean
-      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
+      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
       Dim oResult2 As CVotingResultBase
 
       lNumTests += 1
 
-      oResult.DeleteItem(enuPeriodicity.Daily, 1, Now.Date, "TestB")
-      oResult2 = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
+      oResult.DeleteItem(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB")
+      oResult2 = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
 
-      If oResult.LoadBoolean(enuPeriodicity.Daily, 1, Now.Date, "TestB", bUnAssignedValue) _
-      Or oResult2.LoadBoolean(enuPeriodicity.Daily, 1, Now.Date, "TestB", bUnAssignedValue) Then
+      If oResult.LoadBoolean(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB", bUnAssignedValue) _
+      Or oResult2.LoadBoolean(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB", bUnAssignedValue) Then
          lNumFailed += 1
          If bErrorOnFailure Then
             Err.Raise(-1, "CTesting.TestDataStore", "Item found after it got deleted.")
@@ -632,9 +632,9 @@ Public Class CTesting
       ' Random, so a value left from an earlier run matches only half the time.
       bAssignedValue = Rnd() > 0.5
 
-      oResult.SaveBoolean(enuPeriodicity.Daily, 1, Now.Date, "TestB", bAssignedValue)
+      oResult.SaveBoolean(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB", bAssignedValue)
 
-      If oResult.LoadBoolean(enuPeriodicity.Daily, 1, Now.Date, "TestB", bReadValue) Then
+      If oResult.LoadBoolean(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB", bReadValue) Then
          If bAssignedValue <> bReadValue Then
             lNumFailed += 1
             If bErrorOnFailure Then
@@ -648,8 +648,8 @@ Public Class CTesting
          End If
       End If
 
-      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
-      If oResult.LoadBoolean(enuPeriodicity.Daily, 1, Now.Date, "TestB", bReadValue) Then
+      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+      If oResult.LoadBoolean(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestB", bReadValue) Then
          If bAssignedValue <> bReadValue Then
             lNumFailed += 1
             If bErrorOnFailure Then
@@ -673,16 +673,16 @@ Public Class CTesting
       Dim fAssignedValue As Single
       Dim fReadValue As Single
 
-      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
+      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
       Dim oResult2 As CVotingResultBase
 
       lNumTests += 1
 
-      oResult.DeleteItem(enuPeriodicity.Daily, 1, Now.Date, "TestF")
-      oResult2 = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
+      oResult.DeleteItem(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF")
+      oResult2 = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
 
-      If oResult.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fUnassignedValue) _
-      Or oResult2.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fUnassignedValue) Then
+      If oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fUnassignedValue) _
+      Or oResult2.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fUnassignedValue) Then
          lNumFailed += 1
          If bErrorOnFailure Then
             Err.Raise(-1, "CTesting.TestDataStore", "Item found after it got deleted.")
@@ -691,12 +691,12 @@ Public Class CTesting
 
       ' Adds 1.5 to whatever the load left in the variable, so the saved value differs from what
       ' was there before.
-      oResult.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fAssignedValue)
+      oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fAssignedValue)
       fAssignedValue += 1.5F
 
-      oResult.SaveFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fAssignedValue)
+      oResult.SaveFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fAssignedValue)
 
-      If oResult.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fReadValue) Then
+      If oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fReadValue) Then
          If fAssignedValue <> fReadValue Then
             lNumFailed += 1
             If bErrorOnFailure Then
@@ -710,8 +710,8 @@ Public Class CTesting
          End If
       End If
 
-      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
-      If oResult.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "TestF", fReadValue) Then
+      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+      If oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestF", fReadValue) Then
          If fAssignedValue <> fReadValue Then
             lNumFailed += 1
             If bErrorOnFailure Then
@@ -742,7 +742,7 @@ Public Class CTesting
       Dim aReadValue() As Single
       Dim lNum As Integer
 
-      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
+      Dim oResult As CVotingResultBase = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
 
       lNumTests += 1
 
@@ -753,7 +753,7 @@ Public Class CTesting
       aAssignedValue(2) = 3
 
       ' Invalid data test
-      lNum = oResult.LoadFloatArray(enuPeriodicity.Daily, 1, Now.Date, "TestAF", aUnassignedValue)
+      lNum = oResult.LoadFloatArray(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestAF", aUnassignedValue)
       If lNum > 0 Then
          lNumFailed += 1
          If bErrorOnFailure Then
@@ -761,9 +761,9 @@ Public Class CTesting
          End If
       End If
 
-      oResult.SaveFloatArray(enuPeriodicity.Daily, 1, Now.Date, "TestAF", aAssignedValue)
+      oResult.SaveFloatArray(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestAF", aAssignedValue)
 
-      If Not oResult.LoadFloatArray(enuPeriodicity.Daily, 1, Now.Date, "TestAF", aReadValue) = 3 Or Not aReadValue.Length = 3 Then
+      If Not oResult.LoadFloatArray(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestAF", aReadValue) = 3 Or Not aReadValue.Length = 3 Then
          lNumFailed += 1
          If bErrorOnFailure Then
             Err.Raise(-1, "CTesting.TestDataStore", "Load/Save returned different number of elements!")
@@ -780,8 +780,8 @@ Public Class CTesting
          End If
       End If
 
-      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.Stock)
-      If Not oResult.LoadFloatArray(enuPeriodicity.Daily, 1, Now.Date, "TestAF", aReadValue) = 3 Or Not aReadValue.Length = 3 Then
+      oResult = oData.GetResult("Test", "DELL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+      If Not oResult.LoadFloatArray(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "TestAF", aReadValue) = 3 Or Not aReadValue.Length = 3 Then
          lNumFailed += 1
          If bErrorOnFailure Then
             Err.Raise(-1, "CTesting.TestDataStore", "Load/Save returned different number of elements!")
@@ -817,9 +817,9 @@ Public Class CTesting
       dTimer = Now.Ticks
       For i = 0 To nNumSymbols - 1
          For j = 0 To nNumSaveLoads - 1
-            oResult = oData.GetResult("Test", "DELL" & i.ToString, "US", "NYSE", enuSymbolType.Stock)
-            oResult.SaveFloat(enuPeriodicity.Daily, 1, Now.Date, "RSI-C" & i.ToString, 2)
-            oResult.LoadFloat(enuPeriodicity.Daily, 1, Now.Date, "RSI-C" & i.ToString, fValue)
+            oResult = oData.GetResult("Test", "DELL" & i.ToString, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+            oResult.SaveFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "RSI-C" & i.ToString, 2)
+            oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, Now.Date, "RSI-C" & i.ToString, fValue)
 
             oResult.Dispose()
          Next j
@@ -948,7 +948,7 @@ Public Class CTesting
 
             ' The commitment-of-traders calculation gets the futures profile; every other type
             ' gets the Dow 30 stock profile.
-            If SetupCalcObjectTest(oTestOT, 1000, (nCalcType = enuDPCalculationType.DPCOTCommodity), aoDP) = False Then
+            If SetupCalcObjectTest(oTestOT, 1000, (nCalcType = enuDPCalculationType.enuDPCalculationTypeCOTNetLongData), aoDP) = False Then
                nNumFailed += 1
                Exit Sub
             End If
@@ -1018,7 +1018,7 @@ Public Class CTesting
          nNumTests += 1
 
          ' Get common dps
-         If SetupCalcObjectTest(oTestOT, 1000, (nCalcType = enuDPCalculationType.DPCOTCommodity), aoDP) = False Then
+         If SetupCalcObjectTest(oTestOT, 1000, (nCalcType = enuDPCalculationType.enuDPCalculationTypeCOTNetLongData), aoDP) = False Then
             nNumFailed += 1
             Exit Sub
          End If
@@ -1090,26 +1090,26 @@ Public Class CTesting
       Dim oCalc As CCalculationsBase
 
       Select Case nCalcType
-      Case enuDPCalculationType.DPVolatility
+      Case enuDPCalculationType.enuDPCalculationTypeVolatility
          oCalc = New CCalc_DPVolatility
-      Case enuDPCalculationType.DPTrendLines
+      Case enuDPCalculationType.enuDPCalculationTypeTrendLines
          oCalc = New CCalc_DPTrendLines
-      Case enuDPCalculationType.DPZigZags
+      Case enuDPCalculationType.enuDPCalculationTypePivotPoints
          oCalc = New CCalc_DPZigZags
-      Case enuDPCalculationType.SimpleMovAvg
+      Case enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg
          oCalc = New CCalc_SimpleMovAvg
-      Case enuDPCalculationType.DPMedian
+      Case enuDPCalculationType.enuDPCalculationTypeMedian
          oCalc = New CCalc_DPMedian
-      Case enuDPCalculationType.DPCOTCommodity
+      Case enuDPCalculationType.enuDPCalculationTypeCOTNetLongData
          oCalc = New CCalc_DPCOTData
-      Case enuDPCalculationType.DPPointAndFigure
+      Case enuDPCalculationType.enuDPCalculationTypePointAndFigure
          oCalc = New CCalc_PointAndFigure
       Case Else
          Log("Unknown calc type: " & CInt(nCalcType))
          oCalc = Nothing
       End Select
 
-      oCalc.Term = enuTerm.ShortTerm
+      oCalc.Term = enuTerm.enuTermShort
 
       For j As Int32 = 0 To oCalc.NumParameters - 1
          oCalc.ParameterValue(j) = oCalc.ParameterValueDefault(j)
@@ -1131,7 +1131,7 @@ Public Class CTesting
       Dim aoDPTemp() As COTDPBase
       Dim i As Integer
 
-      oTestOT.GetFocusListData(enuPeriodicity.Daily, 1, aoDP, nNumDPs)
+      oTestOT.GetFocusListData(enuPeriodicity.enuPeriodDaily, 1, aoDP, nNumDPs)
 
       If aoDP Is Nothing Then
          GetDPs = Nothing
@@ -1224,8 +1224,8 @@ Public Class CTesting
                oTestDP = New CDP
                ' The calculation object comes from the data object with the first parameter set.
                ' Each set is then written over it before calculating.
-               oCalc = oTestDP.GetDPCalculation(enuDPCalculationType.DPPointAndFigure, enuTerm.ShortTerm, afParam(0))
-               oTestOT.CreateDataSet(i, oTestDP, j, enuPeriodicity.Daily, 1, False)
+               oCalc = oTestDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParam(0))
+               oTestOT.CreateDataSet(i, oTestDP, j, enuPeriodicity.enuPeriodDaily, 1, False)
                ' Three end records: a fixed 100; 250 records before the end but not below 99; and
                ' 250, or the last record when there are 250 records or fewer. For NumRec 300 these
                ' give 100, 99 and 250; for NumRec 200 they give 100, 99 and 199.
@@ -1270,7 +1270,7 @@ Public Class CTesting
       Dim nSymbolIndex As Int32
       Dim nNumSymbols As Int32
 
-      oTestOT.GetFocusListData(enuPeriodicity.Daily, 1, aoDPs, nNumSymbols)
+      oTestOT.GetFocusListData(enuPeriodicity.enuPeriodDaily, 1, aoDPs, nNumSymbols)
 
       If nNumSymbols = 0 Then
          Const ms As String = "TestStrategyAnticheatRealData: no symbols to test."
@@ -1338,7 +1338,7 @@ Public Class CTesting
       ' Built Param array
       GetParameterCombinations(3, 2, fReversalInPoints, fBoxSizeInPoints, fAllowedOffsetInBox, fPercentToJumpReversal, fMaxPercentToJumpReversal, abOptimize, afParam, nNumParamSets)
 
-      oCalc = oDP.GetDPCalculation(enuDPCalculationType.DPPointAndFigure, enuTerm.ShortTerm, afParam(0))
+      oCalc = oDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePointAndFigure, enuTerm.enuTermShort, afParam(0))
 
       ' Run the anticheating test
       nEndIndex = oDP.NumRec - 1
@@ -1404,7 +1404,7 @@ Public Class CTesting
       Dim oBox As CPNFBox
       For i = 0 To nNumColumns - 1
          oColumn = atColumns(i)
-         If oColumn.nDirection <> enuDirection.Down And oColumn.nDirection <> enuDirection.Up Then
+         If oColumn.nDirection <> enuDirection.enuDirectionDown And oColumn.nDirection <> enuDirection.enuDirectionUp Then
             sErr = String.Format("Columns {0} has invalid direction: {1}", i, oColumn.nDirection)
             Return False
          End If
@@ -1428,7 +1428,7 @@ Public Class CTesting
 
       For i = 0 To nNumBoxes - 1
          oBox = atBoxes(i)
-         If oBox.nDirection <> enuDirection.Down And oBox.nDirection <> enuDirection.Up Then
+         If oBox.nDirection <> enuDirection.enuDirectionDown And oBox.nDirection <> enuDirection.enuDirectionUp Then
             sErr = String.Format("Box {0} has invalid direction: {1}", i, oBox.nDirection)
             Return False
          End If
@@ -1493,7 +1493,7 @@ Public Class CTesting
          End If
          ' A down column keeps its up box and may only move its down box lower. An up column keeps
          ' its down box and may only move its up box higher.
-         If oColumn.nDirection = enuDirection.Down Then
+         If oColumn.nDirection = enuDirection.enuDirectionDown Then
             If oColumn.anBox(1) <> oPrevColumn.anBox(1) Or oColumn.anBox(0) > oPrevColumn.anBox(0) Then
                sErr = String.Format("Column {0}: data from the future has been used.", i)
                Return False
@@ -1810,7 +1810,7 @@ Public Class CTesting
          oPlottable = oVBASTOP
          If oVBASTOP Is Nothing Then Exit Sub
          oDPTest = New CDP
-         CreateVBAStopDataSet(300, enuPeriodicity.Daily, 1, oDPTest, oTradePeriodPC, oDPMgr)
+         CreateVBAStopDataSet(300, enuPeriodicity.enuPeriodDaily, 1, oDPTest, oTradePeriodPC, oDPMgr)
 
          ' CompareMethod.Text ignores case, so the different casings of the ProgIDs do not matter.
          If StrComp(sProgID, "VBASTOP.RisingStop", CompareMethod.Text) = 0 Then
@@ -1832,7 +1832,7 @@ Public Class CTesting
          End If
 
          ' Step through all units of price
-         For oPriceUnit = enuPriceUnit.ATR To enuPriceUnit.Points
+         For oPriceUnit = enuPriceUnit.enuPriceUnitATR To enuPriceUnit.enuPriceUnitPoints
             oVBASTOP.Unit = oPriceUnit
 
             ' Step through Use Close for Signals
@@ -1844,7 +1844,7 @@ Public Class CTesting
                For i = 0 To oPlottable.NumParameters - 1
                   ' Every non-toggle parameter is 1 in each run, so the expected exits hold only
                   ' for that setting.
-                  If oPlottable.ParameterType(i) <> enuParamType.Toggle Then
+                  If oPlottable.ParameterType(i) <> enuParamType.enuParamTypeBoolean Then
                      oPlottable.ParameterValue(i) = 1
                   End If
                Next i
@@ -1905,7 +1905,7 @@ Public Class CTesting
 
 
       ' Set up test data
-      oDP.Initialize("TestSymbol", "US", "NYSE", enuSymbolType.Stock, 0, New CPeriod(nPeriod, nCompression), oTradePeriodPC, oDPMgr, Nothing, Nothing)
+      oDP.Initialize("TestSymbol", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0, New CPeriod(nPeriod, nCompression), oTradePeriodPC, oDPMgr, Nothing, Nothing)
       oDP.SetNumRec(nNumRec)
 
       fVolume = 1000
@@ -1958,7 +1958,7 @@ Public Class CTesting
          oPlottable = oSystem
          If oSystem Is Nothing Then Exit Sub
          oDPTest = New CDP
-         CreateVBAStopDataSet(300, enuPeriodicity.Daily, 1, oDPTest, oTradePeriodPC, oDPMgr)
+         CreateVBAStopDataSet(300, enuPeriodicity.enuPeriodDaily, 1, oDPTest, oTradePeriodPC, oDPMgr)
 
          ' The signal range is set only for this ProgID; for others, start and end both stay 0.
          If StrComp(sProgID, "VBASystem.RisingPeriodSystem", CompareMethod.Text) = 0 Then
@@ -1968,7 +1968,7 @@ Public Class CTesting
 
          ' The stops must be unfixed in order to modify. Set FixedValue to the default value.
          For i = 0 To oPlottable.NumParameters - 1
-            If oPlottable.ParameterType(i) <> enuParamType.Toggle Then
+            If oPlottable.ParameterType(i) <> enuParamType.enuParamTypeBoolean Then
                oPlottable.ParameterValue(i) = 1
             End If
          Next i
@@ -1979,7 +1979,7 @@ Public Class CTesting
          oSignals = New CSignals
          oSystem.CreateSignals(nStartSig, nEndSig, oDPTest, oSignals, goIndiLib)
 
-         If oSignals.LastSignal <> enuSignals.Sell OrElse CType(oSignals, CSignals).ArrSignals(0) <> enuSignals.Buy OrElse CType(oSignals, CSignals).NumberOfSignals <> oDPTest.NumRec - 1 Then
+         If oSignals.LastSignal <> enuSignals.enuSignalsShort OrElse CType(oSignals, CSignals).ArrSignals(0) <> enuSignals.enuSignalsLong OrElse CType(oSignals, CSignals).NumberOfSignals <> oDPTest.NumRec - 1 Then
             lNumFailed += 1
             Log("TestVBASystem ( " & sProgID & "): Last signal changed for VBA system!")
             If bErrorOnFailure Then
@@ -2178,20 +2178,20 @@ Public Class CTesting
       End If
 
       pos.Quantity = 1
-      pos.SymbolType = enuSymbolType.Option
+      pos.SymbolType = enuSymbolType.enuSymbolTypeOption
 
       ' A stock value of zero or less is replaced by 5 for the contract lookup only; the option is
       ' still priced with fStockEntryValue.
       If fStockEntryValue > 0 Then
-         oOptionContract = oDP.OptionData.GetContractsByInTheMoney(Math.Abs(nITM), (nITM > 0), IOptionable.enuMoneyOffset.None, lExpirationDaysInFuture, lExpMonthsInFuture, bCall, fStockEntryValue, dtEntryDate, oDP.Symbol, False, False)
+         oOptionContract = oDP.OptionData.GetContractsByInTheMoney(Math.Abs(nITM), (nITM > 0), IOptionable.enuMoneyOffset.enuStrike, lExpirationDaysInFuture, lExpMonthsInFuture, bCall, fStockEntryValue, dtEntryDate, oDP.Symbol, False, False)
       Else
-         oOptionContract = oDP.OptionData.GetContractsByInTheMoney(Math.Abs(nITM), (nITM > 0), IOptionable.enuMoneyOffset.None, lExpirationDaysInFuture, lExpMonthsInFuture, bCall, 5, dtEntryDate, oDP.Symbol, False, False)
+         oOptionContract = oDP.OptionData.GetContractsByInTheMoney(Math.Abs(nITM), (nITM > 0), IOptionable.enuMoneyOffset.enuStrike, lExpirationDaysInFuture, lExpMonthsInFuture, bCall, 5, dtEntryDate, oDP.Symbol, False, False)
       End If
 
       If oOptionContract Is Nothing Then Return Nothing
 
       pos.Symbol = oOptionContract.Contract.Symbol
-      pos.SymbolType = enuSymbolType.Option
+      pos.SymbolType = enuSymbolType.enuSymbolTypeOption
       pos.Contract = oOptionContract.Contract
       pos.StockPriceAtEntry = fStockEntryValue
 
@@ -2242,9 +2242,9 @@ Public Class CTesting
          oDPTest = New CDP
          ' The data set is then keyed as a stock so that options data can be loaded for the option
          ' positions.
-         oTesting.CreateDataSet(nPos, oDPTest, 500, enuPeriodicity.Daily, 1, True)
+         oTesting.CreateDataSet(nPos, oDPTest, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
-         CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.Stock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
+         CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
          oDPTest.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
 
          ' Realistic data
@@ -2252,7 +2252,7 @@ Public Class CTesting
 
          For nUseClosePrice = 0 To 1
             ' Step through all units of price
-            For oPriceUnit = enuPriceUnit.ATR To enuPriceUnit.Points
+            For oPriceUnit = enuPriceUnit.enuPriceUnitATR To enuPriceUnit.enuPriceUnitPoints
 
                ' Loop through all position combinations
                For nPosTest = 0 To GetNumPositionTests(oStop.PositionBased) - 1
@@ -2268,11 +2268,11 @@ Public Class CTesting
                         For n = -20 To 50 Step 10
 
                            Select Case oPriceUnit
-                           Case enuPriceUnit.Points
+                           Case enuPriceUnit.enuPriceUnitPoints
                               goProcess.ProcessMajor = sProgID & " (" & nPos & ") - Points - " & IIf(oStop.UseClosePrice, "Close Price", "High/Low Price") & ", " & nUseClosePrice & ", " & nPosTest & ", " & nPriceInd & ", " & n
-                           Case enuPriceUnit.Percent
+                           Case enuPriceUnit.enuPriceUnitPercent
                               goProcess.ProcessMajor = sProgID & " (" & nPos & ") - Percent - " & IIf(oStop.UseClosePrice, "Close Price", "High/Low Price") & ", " & nUseClosePrice & ", " & nPosTest & ", " & nPriceInd & ", " & n
-                           Case enuPriceUnit.ATR
+                           Case enuPriceUnit.enuPriceUnitATR
                               goProcess.ProcessMajor = sProgID & " (" & nPos & ") - ATR - " & IIf(oStop.UseClosePrice, "Close Price", "High/Low Price") & ", " & nUseClosePrice & ", " & nPosTest & ", " & nPriceInd & ", " & n
 
                            End Select
@@ -2355,7 +2355,7 @@ Public Class CTesting
 
                                        ' Now test
                                        oTypeExitInfo.nExitBar = i
-                                       oTypeExitInfo.nSigExit = ZenveLor.enuStops.NthNoStop
+                                       oTypeExitInfo.nSigExit = ZenveLor.enuStops.enuStopEndOfData
                                        oStop.CalculateExit(True, oDPTest, goIndiLib, nRec, oDPTest.Close(nRec), False, aoZigZag, aoZigZag, aoPos, oTypeExitInfo)
 
                                        If oTypeExitInfo.nExitBar > i Then
@@ -2366,7 +2366,7 @@ Public Class CTesting
                                           sError = "Stop: %1; "
                                           sError = TL(sError, sProgID)
                                           sError = sError & TL("Error: A stop given a long signal has increased the exit record it was given.  This value should only decrease.")
-                                       ElseIf oTypeExitInfo.nExitBar < i AndAlso oTypeExitInfo.nSigExit = ZenveLor.enuStops.NthNoStop Then
+                                       ElseIf oTypeExitInfo.nExitBar < i AndAlso oTypeExitInfo.nSigExit = ZenveLor.enuStops.enuStopEndOfData Then
                                           lNumFailed += 1
                                           If bErrorOnFailure Then
                                              Err.Raise(-1, "TestStop", "Exitrecord set, but not the exit signal!")
@@ -2378,7 +2378,7 @@ Public Class CTesting
 
                                        ' Now test
                                        oTypeExitInfo.nExitBar = i
-                                       oTypeExitInfo.nSigExit = ZenveLor.enuStops.NthNoStop
+                                       oTypeExitInfo.nSigExit = ZenveLor.enuStops.enuStopEndOfData
                                        oStop.CalculateExit(False, oDPTest, goIndiLib, nRec, oDPTest.Close(nRec), False, aoZigZag, aoZigZag, aoPos, oTypeExitInfo)
 
                                        If oTypeExitInfo.nExitBar > i Then
@@ -2389,7 +2389,7 @@ Public Class CTesting
                                           sError = "Stop: %1; "
                                           sError = TL(sError, sProgID)
                                           sError = sError & TL("Error: A stop given a short signal has increased the exit record it was given.  This value should only decrease.")
-                                       ElseIf oTypeExitInfo.nExitBar < i AndAlso oTypeExitInfo.nSigExit = ZenveLor.enuStops.NthNoStop Then
+                                       ElseIf oTypeExitInfo.nExitBar < i AndAlso oTypeExitInfo.nSigExit = ZenveLor.enuStops.enuStopEndOfData Then
                                           lNumFailed += 1
                                           If bErrorOnFailure Then
                                              Err.Raise(-1, "TestStop", "Exitrecord set, but not the exit signal!")
@@ -2469,7 +2469,7 @@ Public Class CTesting
 
          ' Test the optimization properties
          For i = 0 To oPlottable.NumParameters - 1
-            If oPlottable.ParameterType(i) = enuParamType.Variable Then
+            If oPlottable.ParameterType(i) = enuParamType.enuParamTypeFloat Then
                oPlottable.ParameterValue(i) = 2
                ' Only calls every getter, so a property that throws fails the test; the string
                ' itself is never checked.
@@ -2477,7 +2477,7 @@ Public Class CTesting
                oPlottable.ParameterIncrementValue(i) & oPlottable.ParameterFixedValue(i) & oPlottable.ParameterName(i) & _
                oPlottable.ParameterDisplayMin(i) & oPlottable.ParameterDisplayMax(i) & oPlottable.ParameterValue(i)
 
-            ElseIf oPlottable.ParameterType(i) = enuParamType.Toggle Then
+            ElseIf oPlottable.ParameterType(i) = enuParamType.enuParamTypeBoolean Then
                ' Clears a toggle's text and writes the original back.
                sText = oPlottable.ParameterValueString(i)
                oPlottable.ParameterValueString(i) = ""
@@ -2490,7 +2490,7 @@ Public Class CTesting
          lNumTries = 1
 
          For i = 0 To oPlottable.NumParameters - 1
-            If oPlottable.ParameterType(i) <> enuParamType.Toggle Then
+            If oPlottable.ParameterType(i) <> enuParamType.enuParamTypeBoolean Then
                If oPlottable.ParameterOptimized(i) Then
                   ' Each optimized parameter multiplies the count by 1 + Fix((max - min) /
                   ' increment). A range of 1 to 20 with step 1 gives 20 values, and two such
@@ -2572,7 +2572,7 @@ Public Class CTesting
          oStop = CVotingEngineLib.CreatePlottableObject(sProgID)
          oVoteLine = New VTGraphs110.CSystemPlot
 
-         oStop.Unit = enuPriceUnit.ATR
+         oStop.Unit = enuPriceUnit.enuPriceUnitATR
 
          ' Get parameters as a string
          If oStop.NumParameters > 0 Then
@@ -2598,9 +2598,9 @@ Public Class CTesting
 
                   ' Get set up to calculate
                   oDPTest = New CDP
-                  oTesting.CreateDataSet(i, oDPTest, nPr2, enuPeriodicity.Daily, 1, True)
+                  oTesting.CreateDataSet(i, oDPTest, nPr2, enuPeriodicity.enuPeriodDaily, 1, True)
 
-                  CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.Stock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
+                  CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
 
                   oDPTest.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
 
@@ -2618,13 +2618,13 @@ Public Class CTesting
                   ' Buy and Sell alternate on records 0 to nPr2 - 2, and the last record gets
                   ' SignalOverride. With 4 records that gives Buy, Sell, Buy, override.
                   For nPr4 = 0 To nPr2 - 2
-                     oSignal.AddSignal(IIf(nPr4 Mod 2 = 0, ZenveLor.enuSignals.Buy, ZenveLor.enuSignals.Sell), nPr4, aoPos)
+                     oSignal.AddSignal(IIf(nPr4 Mod 2 = 0, ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort), nPr4, aoPos)
                   Next nPr4
 
-                  If nPr2 > 0 Then oSignal.AddSignal(ZenveLor.enuSignals.SignalOverride, nPr2 - 1)
+                  If nPr2 > 0 Then oSignal.AddSignal(ZenveLor.enuSignals.enuSignalsExit, nPr2 - 1)
 
                   ' Now plot
-                  oVoteLine.Initialize(oChart, oDPTest, enuPeriodicity.Daily, 1, "", enuPlotType.PlotSkip)
+                  oVoteLine.Initialize(oChart, oDPTest, enuPeriodicity.enuPeriodDaily, 1, "", enuPlotType.enuPlotTypeSystem)
                   oVoteLine.Name = oStop.Name & " (" & sParam & ")"
 
                   oStop.Plot(oDPTest, oSignal, goIndiLib, oVoteLine, anZigZag, anZigZag)
@@ -2698,16 +2698,16 @@ Public Class CTesting
          For nRec = 200 To 300
             For n = 0 To 1
 
-               For oPriceUnit = enuPriceUnit.ATR To enuPriceUnit.Points
+               For oPriceUnit = enuPriceUnit.enuPriceUnitATR To enuPriceUnit.enuPriceUnitPoints
                   For nSide = 0 To 1
                      goProcess.DoEvents(False)
 
                      Select Case oPriceUnit
-                     Case enuPriceUnit.ATR
+                     Case enuPriceUnit.enuPriceUnitATR
                         sBuySellText = "ATR"
-                     Case enuPriceUnit.Percent
+                     Case enuPriceUnit.enuPriceUnitPercent
                         sBuySellText = "Percent"
-                     Case enuPriceUnit.Points
+                     Case enuPriceUnit.enuPriceUnitPoints
                         sBuySellText = "Points"
                      Case Else
                         sBuySellText = ""
@@ -2726,9 +2726,9 @@ Public Class CTesting
                      oStop.Unit = oPriceUnit
                      oStop.UseClosePrice = False
                      bSelected = (nSide <> 0)
-                     nBuySell = ZenveLor.enuStops.NthNoStop
+                     nBuySell = ZenveLor.enuStops.enuStopEndOfData
                      oDP = New CDP
-                     oTesting.CreateDataSet(n, oDP, 500, enuPeriodicity.Daily, 1, True)
+                     oTesting.CreateDataSet(n, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
                      ' These calculate exit functions calculate the stop level
                      nCurLow = oDP.Close(nRec)
@@ -2747,7 +2747,7 @@ Public Class CTesting
 
                      ' nBuySell was just set to NthNoStop, so the Else branch is the one that
                      ' runs.
-                     If nBuySell <> ZenveLor.enuStops.NthNoStop Then
+                     If nBuySell <> ZenveLor.enuStops.enuStopEndOfData Then
                         nNewCurrent2 = nCurrentStopValue2 + (0.2F * Rnd())
                         nNewCurrent1 = nCurrentStopValue2 - (0.2F * Rnd())
                      Else
@@ -2850,17 +2850,17 @@ Public Class CTesting
          For nRecs = 200 To 300
 
             For nDataSet = 0 To 1
-               For oPriceUnit = enuPriceUnit.ATR To enuPriceUnit.Points
+               For oPriceUnit = enuPriceUnit.enuPriceUnitATR To enuPriceUnit.enuPriceUnitPoints
                   For i = 0 To 1
 
                      goProcess.DoEvents(False)
 
                      Select Case oPriceUnit
-                     Case enuPriceUnit.ATR
+                     Case enuPriceUnit.enuPriceUnitATR
                         sBuySellText = "ATR"
-                     Case enuPriceUnit.Percent
+                     Case enuPriceUnit.enuPriceUnitPercent
                         sBuySellText = "Percent"
-                     Case enuPriceUnit.Points
+                     Case enuPriceUnit.enuPriceUnitPoints
                         sBuySellText = "Points"
                      Case Else
                         sBuySellText = ""
@@ -2881,9 +2881,9 @@ Public Class CTesting
 
                      ' Test for changes in the entire future
                      oDP = New CDP
-                     oTesting.CreateDataSet(nDataSet, oDP, 500, enuPeriodicity.Daily, 1, True)
+                     oTesting.CreateDataSet(nDataSet, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
-                     CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.Stock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
+                     CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
 
                      ' Change all prices in the future
                      'Bug 1261
@@ -3042,11 +3042,11 @@ Public Class CTesting
                   ' later pass hands the same prices back with one record fewer.
                   For nRec = 499 To 0 Step -1
 
-                     CreateStopsData(j, oDP, oTradePeriodPC, nRec + 1, enuPeriodicity.Daily, 1, (nRec = 499))
+                     CreateStopsData(j, oDP, oTradePeriodPC, nRec + 1, enuPeriodicity.enuPeriodDaily, 1, (nRec = 499))
                      goProcess.ProcessMajor = TL("Testing: %1 (%2); CalculateParams", sProgID, nRec)
 
                      For nLongShort = 0 To 1
-                        For oPriceUnit = enuPriceUnit.ATR To enuPriceUnit.Points
+                        For oPriceUnit = enuPriceUnit.enuPriceUnitATR To enuPriceUnit.enuPriceUnitPoints
                            For nPriceInd = 0 To 1
 
                               For i = 0 To GetNumPositionTests(oStop.PositionBased) - 1
@@ -3067,11 +3067,11 @@ Public Class CTesting
                                     If Not aoPos Is Nothing Then
 
                                        Select Case oPriceUnit
-                                       Case enuPriceUnit.ATR
+                                       Case enuPriceUnit.enuPriceUnitATR
                                           sBuySellText = "ATR"
-                                       Case enuPriceUnit.Percent
+                                       Case enuPriceUnit.enuPriceUnitPercent
                                           sBuySellText = "Percent"
-                                       Case enuPriceUnit.Points
+                                       Case enuPriceUnit.enuPriceUnitPoints
                                           sBuySellText = "Points"
                                        End Select
 
@@ -3190,7 +3190,7 @@ Public Class CTesting
       ReDim afOpenInt(lNumRec - 1)
       ReDim atDate(lNumRec - 1)
 
-      oDP.Initialize("DELL", "US", "NASDAQ", enuSymbolType.Stock, 0, New CPeriod(nPeriodicity, nCompression), oTradePeriodPC, Nothing, Nothing, Nothing, True)
+      oDP.Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, New CPeriod(nPeriodicity, nCompression), oTradePeriodPC, Nothing, Nothing, Nothing, True)
       oDP.SetNumRec(lNumRec)
       CType(oDP, CNSDPBase).OptionData = goGlobals.goOptionsDataManager.LoadOptionable(CType(oDP, CNSDPBase).Symbol, CType(oDP, CNSDPBase).Country, CType(oDP, CNSDPBase).Exchange, CType(oDP, CNSDPBase).SymbolType)
 
@@ -3285,9 +3285,9 @@ Public Class CTesting
       Try
          ' A realistic stock with fairly lengthy history
          oDP = New CDP
-         oTesting.CreateDataSet(0, oDP, 500, enuPeriodicity.Daily, 1, True)
+         oTesting.CreateDataSet(0, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
-         CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.Stock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
+         CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
          oDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
          ' Realistic data

@@ -308,7 +308,7 @@ Partial Public Class CTradeScope
             sStatus = modLocalize.TL("Collecting Samples (%1 of %2): %3.", i + 1, nNumSymbols, colSymbols(i).sSymbol)
             oFrmTradeScope.sbMainStatus.Panels(0).Text = sStatus
 
-            oDP = goTradeScopeMgr.moDPMgr.GetDPEx(colSymbols(i).sSymbol, colSymbols(i).sCountry, colSymbols(i).sExchange, colSymbols(i).nSymbolType, colSymbols(i), ZenveLor.enuPeriodicity.enuPeriodicityDaily, 1, True)
+            oDP = goTradeScopeMgr.moDPMgr.GetDPEx(colSymbols(i).sSymbol, colSymbols(i).sCountry, colSymbols(i).sExchange, colSymbols(i).nSymbolType, colSymbols(i), ZenveLor.enuPeriodicity.enuPeriodDaily, 1, True)
 
             goProcess.ProcessMajor = sStatus
             GetDataCollectionRecords(oDP, nStartRec, nNumRec)
@@ -382,7 +382,7 @@ Partial Public Class CTradeScope
             msTemplate = sTemplate
         End If
 
-        modAIUtils.UpdateAIDataTables(mcolVariables, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mdtMeasurements, mdtSystemParams)
+        modAIUtils.UpdateAIDataTables(mcolVariables, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mdtMeasurements, mdtSystemParams)
 
         SaveSettings()
 
@@ -390,7 +390,7 @@ Partial Public Class CTradeScope
         DeleteScripts()
 
         'save measurements to scripts
-        modAIUtils.SaveInputScripts(mdtMeasurements, Nothing, Nothing, msVBARootName, msVBABaseName, IIf(mbStrategy, msStrategy, msName), VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, mbStrategy, True)
+        modAIUtils.SaveInputScripts(mdtMeasurements, Nothing, Nothing, msVBARootName, msVBABaseName, IIf(mbStrategy, msStrategy, msName), VelnoMex.modAITypes.enuAIType.enuTradeScope, mbStrategy, True)
 
     End Sub
 
@@ -443,9 +443,9 @@ Partial Public Class CTradeScope
             LoadMeasurements()
             LoadSettings()
 
-            modAIUtils.InitInputs(mdtMeasurements, mdtSystemParams, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mcolVariables)
+            modAIUtils.InitInputs(mdtMeasurements, mdtSystemParams, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mcolVariables)
 
-            VTVBA110.CIDE.GetInstance().Compile(ZenveLor.enuVBACompileProject.enuVBACompileProjectTradeScope, msName, False, False, False, False, Date.MinValue, sSource)
+            VTVBA110.CIDE.GetInstance().Compile(ZenveLor.enuVBACompileProject.enuCompileTradeScopes, msName, False, False, False, False, Date.MinValue, sSource)
 
             If Not LoadGrid("") Then
 
@@ -486,13 +486,13 @@ Partial Public Class CTradeScope
             LoadMeasurements()
             LoadSettings()
 
-            modAIUtils.InitInputs(mdtMeasurements, mdtSystemParams, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mcolVariables)
+            modAIUtils.InitInputs(mdtMeasurements, mdtSystemParams, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mcolVariables)
 
             If bCompile Then
 
                 'Save the measurement scripts
                 DeleteScripts()
-                modAIUtils.SaveInputScripts(mdtMeasurements, Nothing, Nothing, msVBARootName, msVBABaseName, IIf(mbStrategy, msStrategy, msName), VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, mbStrategy, True)
+                modAIUtils.SaveInputScripts(mdtMeasurements, Nothing, Nothing, msVBARootName, msVBABaseName, IIf(mbStrategy, msStrategy, msName), VelnoMex.modAITypes.enuAIType.enuTradeScope, mbStrategy, True)
 
             End If
 
@@ -548,17 +548,17 @@ Partial Public Class CTradeScope
             End If
 
 
-            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 oDailyDP = oDP
             Else
-                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPPartial, ZenveLor.enuPeriodicity.enuPeriodicityDaily, 1)
+                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
             End If
 
             If oDailyDP.NumRec < 2 Then
                 Exit Function
             End If
 
-            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
+            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
                 Exit Function
             End If
 
@@ -589,10 +589,10 @@ Partial Public Class CTradeScope
 
         Try
 
-            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 oDailyDP = oDP
             Else
-                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPPartial, ZenveLor.enuPeriodicity.enuPeriodicityDaily, 1)
+                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
             End If
 
             ' At least two daily bars are needed, because the PreviousClose anchor reads one
@@ -604,7 +604,7 @@ Partial Public Class CTradeScope
             ' Refreshes timeframes from goVote before inputs are computed.
             GetTimeframes()
 
-            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
+            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
                 Return 0
             End If
 
@@ -630,10 +630,10 @@ Partial Public Class CTradeScope
             If oDP.Period.TimeBased = False Then Exit Function
 
 
-            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 oDailyDP = oDP
             Else
-                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPPartial, ZenveLor.enuPeriodicity.enuPeriodicityDaily, 1)
+                oDailyDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
             End If
 
             If oDailyDP.NumRec < 2 Then
@@ -645,7 +645,7 @@ Partial Public Class CTradeScope
 
             ' UploadData reads mcolTimeframes, so the caller's set replaces the goVote set
             ' until GetTimeframes runs again.
-            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
+            If modAIUtils.UploadData(mcolVariables, oDailyDP, 0, oDailyDP.NumRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, mcolTimeframes, Nothing, Nothing) = False Then
                 Exit Function
             End If
 
@@ -715,10 +715,10 @@ Partial Public Class CTradeScope
 
         ' Historical and Analyze modes forecast as of OT_Now. Other modes use the last daily
         ' bar.
-        bDaily = (VelnoMex.modUtilityMain.goGlobals.Mode = ZenveLor.enuMode.enuModeHistorical OrElse VelnoMex.modUtilityMain.goGlobals.Mode = ZenveLor.enuMode.enuModeAnalyze)
+        bDaily = (VelnoMex.modUtilityMain.goGlobals.Mode = ZenveLor.enuMode.SIMULATION_MODE OrElse VelnoMex.modUtilityMain.goGlobals.Mode = ZenveLor.enuMode.LAB_MODE)
 
         If nHistRec > 0 Then
-            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 nDDRec = nHistRec
             Else
                 nDDRec = oDailyDP.FindRecordByDate(oDP.Date(nHistRec))
@@ -810,7 +810,7 @@ Partial Public Class CTradeScope
                 nDataRec = IIf(mnAnchor = enuScopeAnchor.enuPreviousClose, nDDRec - 1, nDDRec)
                 v1 = afData(i + 1, nDataRec)
 
-                If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                     If v1 = Single.MinValue Then
                         v1 = 0
@@ -957,7 +957,7 @@ Partial Public Class CTradeScope
 
             Select Case mnPriceUnit
 
-                Case enuPriceUnit.enuPriceUnitPrice
+                Case enuPriceUnit.enuPriceUnitNone
 
                     ' ATR is taken from the daily bar before nDDRec. At the first daily bar f4
                     ' stays 0.
@@ -979,7 +979,7 @@ Partial Public Class CTradeScope
                         afBinPrices(i) = fBuiltPrice * (1 + afGrid(mnNumVariables, i) / 100)
                     Next
 
-                Case enuPriceUnit.enuPriceUnitPoint
+                Case enuPriceUnit.enuPriceUnitPoints
 
                     For i = 0 To nSample - 2
                         afBinPrices(i) = fBuiltPrice + afGrid(mnNumVariables, i)
@@ -1156,7 +1156,7 @@ Partial Public Class CTradeScope
                 ' rows times records.
                 For lRec = lStartRec To lEndRec
 
-                    If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+                    If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                         nDDRec = lRec
                     Else
                         nDDRec = oDailyDP.FindRecordByDate(oDP.Date(lRec))
@@ -1182,7 +1182,7 @@ Partial Public Class CTradeScope
                                     fThreshold = afData(nVariableIndex + 1, nDDRec)
                                     fDataSample = CSng(oData.Rows(i)(VARIABLE & (nVariableIndex + 1).ToString))
 
-                                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                                         ' test for boolean and tristate measurements
 
@@ -1361,7 +1361,7 @@ Partial Public Class CTradeScope
             onVarType = CType(mcolVariables.Item(nVariableIndex + 1), modAIUtils.TypeInput).nType
 
 
-            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodicityDaily AndAlso oDP.Compression = 1 Then
+            If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily AndAlso oDP.Compression = 1 Then
                 nDDRec = nRec
             Else
                 ' Records past the end map to the last daily bar. Negative records give no
@@ -1385,7 +1385,7 @@ Partial Public Class CTradeScope
 
             fThreshold = afData(nVariableIndex + 1, nDDRec)
 
-            If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+            If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                 ' A missing boolean or tristate value counts as state 0, the same rule used
                 ' when keys were built.
@@ -1449,7 +1449,7 @@ Partial Public Class CTradeScope
         Dim nPeriod As Integer
         Dim oSettings As ZenveLor.TypeAnalyzeSettings
 
-        goWorld.GetAnalyzeSettings(Nothing, ZenveLor.enuPeriodicity.enuPeriodicityNone, 0, oSettings)
+        goWorld.GetAnalyzeSettings(Nothing, ZenveLor.enuPeriodicity.enuPeriodInvalid, 0, oSettings)
 
         If oSettings.bFloatingBacktest Then
 
@@ -1509,7 +1509,7 @@ Partial Public Class CTradeScope
             Dim sFiles() As String
             Dim sPhrases() As String
 
-            sFiles = VTVBA110.CIDE.GetScriptFilesForProject(ZenveLor.enuVBACompileProject.enuVBACompileProjectTradeScope, msName)
+            sFiles = VTVBA110.CIDE.GetScriptFilesForProject(ZenveLor.enuVBACompileProject.enuCompileTradeScopes, msName)
 
             For i = 0 To sFiles.Length - 1
 
@@ -1622,10 +1622,10 @@ Partial Public Class CTradeScope
             Else
                 mnAnchor = oIni.LoadData("Settings", "Anchor", CTradeScope.enuScopeAnchor.enuPreviousClose)
             End If
-            mnPriceUnit = oIni.LoadData("Settings", "PriceUnit", enuPriceUnit.enuPriceUnitPrice)
+            mnPriceUnit = oIni.LoadData("Settings", "PriceUnit", enuPriceUnit.enuPriceUnitNone)
             mnATRPeriod = oIni.LoadData("Settings", "ATRPeriod", 10)
             msDescription = oIni.LoadData("Settings", "Description", String.Empty)
-            mtBinSettings.nBinningMethod = oIni.LoadData("Settings", "BinningMethod", VelnoMex.modAITypes.enuBinningMethod.enuSizeMethod)
+            mtBinSettings.nBinningMethod = oIni.LoadData("Settings", "BinningMethod", VelnoMex.modAITypes.enuBinningMethod.enuEqualSize)
             mtBinSettings.nNumBinsSamples = oIni.LoadData("Settings", "NumBinsSamples", 5)
             mtBinSettings.fMinBin = oIni.LoadData("Settings", "MinBin", -2.0F)
             mtBinSettings.fMaxBin = oIni.LoadData("Settings", "MaxBin", 2.0F)
@@ -1678,10 +1678,10 @@ Partial Public Class CTradeScope
                     If i < mnNumVariables Then
                         onVarType = CType(mcolVariables.Item(i + 1), modAIUtils.TypeInput).nType
                     Else
-                        onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypePrice
+                        onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
                     End If
 
-                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                         ' Boolean and tristate rows store one bound per bin, while binned rows
                         ' store bins - 1 bounds. The grid width is the larger of the two
@@ -1702,10 +1702,10 @@ Partial Public Class CTradeScope
                     If i < mnNumVariables Then
                         onVarType = CType(mcolVariables.Item(i + 1), modAIUtils.TypeInput).nType
                     Else
-                        onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypePrice
+                        onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
                     End If
 
-                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                    If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                         l = manBins(i)
 
@@ -1857,7 +1857,7 @@ Partial Public Class CTradeScope
 
         oIndi = New VTIndi110.CIndicatorLib
 
-        If modAIUtils.UploadData(mcolVariables, oDP, nStartRec, nEndRec - nStartRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuAITypeTradeScope, False, colTimeFrames, Nothing, Nothing) = False Then
+        If modAIUtils.UploadData(mcolVariables, oDP, nStartRec, nEndRec - nStartRec, msVBABaseName, afData, abMissing, VelnoMex.modAITypes.enuAIType.enuTradeScope, False, colTimeFrames, Nothing, Nothing) = False Then
             Exit Sub
         End If
 
@@ -1916,7 +1916,7 @@ Partial Public Class CTradeScope
             If i < mnNumVariables Then 'NOT for training variables
 
                 oVar = CType(mcolVariables.Item(i + 1), modAIUtils.TypeInput)
-                bFixed = oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean AndAlso oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate
+                bFixed = oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuBinary AndAlso oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
                 oBinning = oVar.tBinSettings.nBinningMethod
 
             Else
@@ -1929,7 +1929,7 @@ Partial Public Class CTradeScope
 
                 Select Case oBinning
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuSamplesMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuEqualSamples
 
                         If i = mnNumVariables Then
                             manBins(mnNumVariables) = mtBinSettings.nNumBinsSamples
@@ -1937,7 +1937,7 @@ Partial Public Class CTradeScope
                             manBins(i) = oVar.tBinSettings.nNumBinsSamples
                         End If
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuSizeMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuEqualSize
 
                         If i = mnNumVariables Then
                             manBins(i) = mtBinSettings.nNumBinsSize
@@ -1945,7 +1945,7 @@ Partial Public Class CTradeScope
                             manBins(i) = oVar.tBinSettings.nNumBinsSize
                         End If
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuCustomMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuCustomBoundaries
 
                         If i = mnNumVariables Then
                             asBounds = mtBinSettings.sCustomBoundaries.Split(",".ToCharArray)
@@ -1963,7 +1963,7 @@ Partial Public Class CTradeScope
 
                 manBins(i) = 2
 
-                If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
                     manBins(i) = 3
                 End If
 
@@ -2151,7 +2151,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
                 End If
 
                 Select Case mnPriceUnit
-                    Case enuPriceUnit.enuPriceUnitPrice
+                    Case enuPriceUnit.enuPriceUnitNone
                         f4 = oDP.ATREx(nDDRec, mnATRPeriod)
                         If f4 > 0 Then
                             ' High and Low are stored relative to the anchor price. With
@@ -2166,7 +2166,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
                             amData(0, i) = (afHigh(nDDRec + mnOutlook) - f0) / f0 * 100
                             amData(1, i) = (afLow(nDDRec + mnOutlook) - f0) / f0 * 100
                         End If
-                    Case enuPriceUnit.enuPriceUnitPoint
+                    Case enuPriceUnit.enuPriceUnitPoints
                         amData(0, i) = afHigh(nDDRec + mnOutlook) - f0
                         amData(1, i) = afLow(nDDRec + mnOutlook) - f0
                 End Select
@@ -2175,7 +2175,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                     oVar = CType(mcolVariables.Item(nVarIndex), modAIUtils.TypeInput)
                     ' With the Open anchor, tristate inputs come from the previous bar.
-                    If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate AndAlso mnAnchor = enuScopeAnchor.enuOpen Then
+                    If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary AndAlso mnAnchor = enuScopeAnchor.enuOpen Then
                         amData(nVarIndex + 1, i) = afData(nVarIndex, nRec - 1)
                     Else
                         amData(nVarIndex + 1, i) = afData(nVarIndex, nRec)
@@ -2331,10 +2331,10 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                 Select Case CType(mcolVariables.Item(i + 1), modAIUtils.TypeInput).nType
 
-                    Case VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean
+                    Case VelnoMex.modAITypes.enuAIMeasurementType.enuBinary
                         nBins = 2
 
-                    Case VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate
+                    Case VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
                         nBins = 3
 
                     Case Else
@@ -2424,7 +2424,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                 oVar = CType(mcolVariables.Item(i + 1), modAIUtils.TypeInput)
 
-                bFixed = oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean AndAlso oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate
+                bFixed = oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuBinary AndAlso oVar.nType <> VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
                 oBinning = oVar.tBinSettings.nBinningMethod
 
             Else
@@ -2438,7 +2438,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                 Select Case oBinning
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuSamplesMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuEqualSamples
 
                         If i = mnNumVariables Then
                             manBins(mnNumVariables) = mtBinSettings.nNumBinsSamples
@@ -2505,7 +2505,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
                             End If
                         End If
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuSizeMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuEqualSize
 
                         If i = mnNumVariables Then
 
@@ -2534,7 +2534,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                         End If
 
-                    Case VelnoMex.modAITypes.enuBinningMethod.enuCustomMethod
+                    Case VelnoMex.modAITypes.enuBinningMethod.enuCustomBoundaries
 
                         If i = mnNumVariables Then
                             asBounds = mtBinSettings.sCustomBoundaries.Split(",".ToCharArray)
@@ -2562,7 +2562,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
                 afGrid(i, 0) = 0
                 afGrid(i, 1) = 1
 
-                If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                If oVar.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
                     manBins(i) = 3
                     afGrid(i, 2) = 2 'undefined state bound
                 End If
@@ -2657,7 +2657,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
                 afVariables(j) = CSng(oData.Rows(i).Item(VARIABLE & (j + 1).ToString))
 
-                If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeBoolean OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuAIMeasurementTypeTristate Then
+                If onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary OrElse onVarType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 
                     If afVariables(j) = Single.MinValue Then
                         anClassif(j) = 0
@@ -2796,7 +2796,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
 
         ' Commodities are keyed by the symbol object's "Commodity" value. Data rows and
         ' lookups both key through this function, so they stay consistent.
-        If oDP.SymbolType = ZenveLor.enuSymbolType.enuSymCommodity Then
+        If oDP.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeCommodity Then
 
             oSym = CType(oDP, ZenveLor.COTDPBase).GetSymbolObject
 

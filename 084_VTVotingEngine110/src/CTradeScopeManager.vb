@@ -246,14 +246,14 @@ Public Class CTradeScopeManager
 
                 ' Freshness is judged on daily bars with compression 1. Other series are mapped to
                 ' a daily series first.
-                If oDP.Periodicity = ZenveLor.enuPeriodicity.PERIODICITY_DAILY And oDP.Compression = 1 Then
+                If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily And oDP.Compression = 1 Then
                     oSourceDP = oDP
                 Else
-                    oSourceDP = oDP.GetDP(ZenveLor.enuDPConfirmation.CONFIRMATION_FALSE, ZenveLor.enuPeriodicity.PERIODICITY_DAILY, 1)
+                    oSourceDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
                 End If
 
                 If nRec > 0 Then
-                    If oDP.Periodicity = ZenveLor.enuPeriodicity.PERIODICITY_DAILY And oDP.Compression = 1 Then
+                    If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily And oDP.Compression = 1 Then
                         nLocalRecNum = nRec
                     Else
                         nLocalRecNum = oSourceDP.FindRecordByDate(oDP.Date(nRec))
@@ -261,7 +261,7 @@ Public Class CTradeScopeManager
                 Else
                     ' In the real-time modes, "latest" means the daily bar for the current time
                     ' rather than the last stored bar.
-                    If goGlobals.Mode = ZenveLor.enuMode.MODE_RTREALTIME Or goGlobals.Mode = ZenveLor.enuMode.MODE_RTEODUPDATE Then
+                    If goGlobals.Mode = ZenveLor.enuMode.REAL_MODE Or goGlobals.Mode = ZenveLor.enuMode.AUTO_MODE Then
                         nLocalRecNum = oSourceDP.FindRecordByDate(goGlobals.OT_Now)
                     Else
                         nLocalRecNum = oSourceDP.NumRec - 1

@@ -128,7 +128,7 @@ Public Class CVotingEngineLib
 
                 nStage = 15
                 'Initializes the error handling for the VBA dll
-                modVBA.InitError(sPath, sLogFileName)
+                modOTError.InitError(sPath, sLogFileName)
 
                 nStage = 16
                 'Initializes the error handling for the utilitiy dll
@@ -214,7 +214,7 @@ Public Class CVotingEngineLib
             'Initializes the error handling for the Systems dll
             moSystemsLib.AddFilterException(sExceptionTypeName, nErrorNr)
             'Initializes the error handling for the VBA dll
-            modVBA.AddFilterException(sExceptionTypeName, nErrorNr)
+            modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
             'Initializes the error handling for the utility dll
             modUtility.AddFilterException(sExceptionTypeName, nErrorNr)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sHandledException)
@@ -246,7 +246,7 @@ Public Class CVotingEngineLib
                             moSystemsLib.ErrorOccurred() Or _
                             modUtility.ErrorOccurred() Or _
                             VTLanguage110.modErrorLanguage.ErrorOccurred Or _
-                            modVBA.ErrorOccurred Or _
+                            modOTError.ErrorOccurred Or _
                             goGeneticAlgorithmLib.ErrorOccurred Or _
                             goNeuralNetworkLib.ErrorOccurred Or _
                             moDataStoreLib.ErrorOccurred Or _
@@ -267,7 +267,7 @@ Public Class CVotingEngineLib
             moSystemsLib.ResetError()
             modUtility.ResetError()
             VTLanguage110.modErrorLanguage.ResetError()
-            modVBA.ResetError()
+            modOTError.ResetError()
             goGeneticAlgorithmLib.ResetError()
             goNeuralNetworkLib.ResetError()
             moDataStoreLib.ResetError()
@@ -362,14 +362,14 @@ Public Class CVotingEngineLib
 
             If goSecurity.AuthorizedPRO Then
                 'Insert VBA scripts that could have changed:
-                AddVBAScript(enumVBAScriptType.cstrIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
-                AddVBAScript(enumVBAScriptType.cstrFilter, gcolAllFilters, gcolAllfiltersPath, Nothing, "VBAFilter.")
-                AddVBAScript(enumVBAScriptType.cstrStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
-                AddVBAScript(enumVBAScriptType.cstrSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
+                AddVBAScript(enumVBAScriptType.enuIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
+                AddVBAScript(enumVBAScriptType.enuFilter, gcolAllFilters, gcolAllfiltersPath, Nothing, "VBAFilter.")
+                AddVBAScript(enumVBAScriptType.enuStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
+                AddVBAScript(enumVBAScriptType.enuSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
             End If
 
-            AddVBAScript(enumVBAScriptType.cstrQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
-            AddVBAScript(enumVBAScriptType.cstrMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
+            AddVBAScript(enumVBAScriptType.enuQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
+            AddVBAScript(enumVBAScriptType.enuMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
 
             Return ValidatePlugins(mcolPaths)
 
@@ -547,7 +547,7 @@ Public Class CVotingEngineLib
         Get
             Dim sHandledException As String = String.Empty
             Try
-                Return enumNotifyPriority.ecNotifyNormal
+                Return enumNotifyPriority.enuMedium
 
             Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sHandledException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sHandledException, False)
@@ -574,14 +574,14 @@ Public Class CVotingEngineLib
         Dim sHandledException As String = String.Empty
         Try
             'Update indicators
-            AddVBAScript(enumVBAScriptType.cstrIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
-            AddVBAScript(enumVBAScriptType.cstrQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
+            AddVBAScript(enumVBAScriptType.enuIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
+            AddVBAScript(enumVBAScriptType.enuQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
             'Update systems
-            AddVBAScript(enumVBAScriptType.cstrSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
+            AddVBAScript(enumVBAScriptType.enuSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
             'Update stops
-            AddVBAScript(enumVBAScriptType.cstrStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
+            AddVBAScript(enumVBAScriptType.enuStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
             'Update measurements
-            AddVBAScript(enumVBAScriptType.cstrMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
+            AddVBAScript(enumVBAScriptType.enuMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
 
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sHandledException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sHandledException, False)
@@ -593,24 +593,24 @@ Public Class CVotingEngineLib
         Try
 
             Select Case nType
-                Case enumVBAScriptType.cstrIndicator
+                Case enumVBAScriptType.enuIndicator
                     DeleteVBAScript(sProgId, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects)
-                Case enumVBAScriptType.cstrQuickIndicator
+                Case enumVBAScriptType.enuQuickIndicator
                     DeleteVBAScript(sProgId, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects)
-                Case enumVBAScriptType.cstrSystem
+                Case enumVBAScriptType.enuSystem
                     DeleteVBAScript(sProgId, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects)
-                Case enumVBAScriptType.cstrStop
+                Case enumVBAScriptType.enuStop
                     DeleteVBAScript(sProgId, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects)
-                Case enumVBAScriptType.cstrFilter
+                Case enumVBAScriptType.enuFilter
                     DeleteVBAScript(sProgId, gcolAllFilters, gcolAllfiltersPath, Nothing)
-                Case enumVBAScriptType.cstrMeasurement
+                Case enumVBAScriptType.enuMeasurement
                     DeleteVBAScript(sProgId, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing)
-                Case enumVBAScriptType.cstrDatafeed
-                Case enumVBAScriptType.cstrEngineReportScript
-                Case enumVBAScriptType.cstrEngineReportLibrary
-                Case enumVBAScriptType.cstrApplication
-                Case enumVBAScriptType.cstrDelegatesUpdated
-                Case enumVBAScriptType.cstrBroker
+                Case enumVBAScriptType.enuInvalid
+                Case enumVBAScriptType.enuInvalid
+                Case enumVBAScriptType.enuInvalid
+                Case enumVBAScriptType.enuInvalid
+                Case enumVBAScriptType.enuInvalid
+                Case enumVBAScriptType.enuInvalid
             End Select
 
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sHandledException)

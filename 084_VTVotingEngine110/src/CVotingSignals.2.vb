@@ -323,7 +323,7 @@ Partial Public Class CVotingSignals : Inherits CVotingSignalsBase : Implements I
                     If tSignal.tVoteLine.nNumSignals > 0 Then
                         ' This masks out the sigEntry bit, so other bits set in the same signal do
                         ' not affect the test.
-                        bSigIndicatesEntry = ((tSignal.tVoteLine.anSig(tSignal.tVoteLine.nNumSignals - 1) And enuSigParts.sigEntry) = enuSigParts.sigEntry)
+                        bSigIndicatesEntry = ((tSignal.tVoteLine.anSig(tSignal.tVoteLine.nNumSignals - 1) And modSignals.SIG_ENTER) = modSignals.SIG_ENTER)
                     End If
                 End If
             End If
@@ -437,7 +437,7 @@ Partial Public Class CVotingSignals : Inherits CVotingSignalsBase : Implements I
             If IsNothing(aoOrders) = False Then
                 ' In interactive mode the progress text does not name the symbol; otherwise it
                 ' does.
-                If goGlobals.Mode = enuMode.Interactive Then
+                If goGlobals.Mode = enuMode.REAL_MODE Then
                     goProcess.ProcessMajor = TIIf(tAnalyzeSettings.bDSSEnabled, TL("DSS: "), String.Empty) & TL("Saving orders for symbol.")
                 Else
                     goProcess.ProcessMajor = TIIf(tAnalyzeSettings.bDSSEnabled, TL("DSS: "), String.Empty) & TL("Saving orders for: %1", msSymbol)
@@ -511,7 +511,7 @@ Partial Public Class CVotingSignals : Inherits CVotingSignalsBase : Implements I
                 t_Stats = Nothing
                 ' An unknown period gives an otherwise empty result whose sig is sigError, so
                 ' callers can tell it apart from real statistics.
-                t_Stats.sig = enuSigKeys.sigError
+                t_Stats.sig = -1
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)

@@ -329,7 +329,7 @@ Partial Public Class CVotingSignals
                 oSourceSignals.CopyTo(oCopySignals, bTracks, bVote, bFilter)
 
                 '   06/16/2011: 0==neutral, 8==pass-through utility buy&hold long
-                If oSourceSignals.tStats.sig <> Enums.enuSigType.NEUTRAL And Not oSourceSignals.tStats.sig = Enums.enuSigType.SYN_B_H_UTILITY Then
+                If oSourceSignals.tStats.sig <> 0 And Not oSourceSignals.tStats.sig = 8 Then
                     ' Signals that are neither neutral nor the buy-and-hold utility type are
                     ' labelled with the destination's UniqueID as their strategy. If that id is
                     ' empty, the strategy written by TypeSignals.CopyTo is kept.

@@ -195,7 +195,7 @@ Partial Public Class CVotingSignals
             tVotedFilter.sShortName = ""
             Me.nPeriodicity = nPeriodicity
             Me.nCompression = nCompression
-            Me.tStats.sig = enuStatsSignificance.Normal
+            Me.tStats.sig = 0
         End Sub
         Public Sub Merge(tSourceSignals As TypeSignals, nStartRec As Integer, nEndRec As Integer, bOverwriteEntireSection As Boolean)
             Dim tTrack As TypeTrack
@@ -502,7 +502,7 @@ Partial Public Class CVotingSignals
                     ' No destination order falls in the range, so source orders are appended,
                     ' except when the last existing order's exit execution is 496, in which case
                     ' nothing is merged.
-                    If nNumOrders > 0 AndAlso Me.aoOrders(nNumOrders - 1).nExitExecution = CType(496, enuOrderExecutions) Then
+                    If nNumOrders > 0 AndAlso Me.aoOrders(nNumOrders - 1).nExitExecution = CType(496, enuStops) Then
                         Exit Sub
                     Else
                         nDstStartOrder = nNumOrders
@@ -639,7 +639,7 @@ Partial Public Class CVotingSignals
                         .nSigExitRec = oDPTo.NumRec - 1
                         .dSigExitDate = oDPTo.Date(.nSigExitRec)
                         .nExitRec = oDPTo.NumRec - 1
-                        .nExitExecution = enuOrderExecutions.ForceClose
+                        .nExitExecution = enuStops.enuStopEndOfData
                         .fExitValue = oDPTo.Close(oDPTo.NumRec - 1)
                         oPD.SetExchangeRate(.nExitRec, .fExitValue)
                         .fExitExchangeRate = oPD.ExchangeRate

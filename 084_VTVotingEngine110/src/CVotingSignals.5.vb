@@ -257,7 +257,7 @@ Partial Public Class CVotingSignals
             ' False. It holds when the order is the last one or the next order signals at or after
             ' nRec. It is dropped when the pivot exit for this bar's date, bull or bear by the
             ' order's direction, has reached the order's signal exit.
-            If goGlobals.Mode = enuMode.Trading Or goGlobals.Mode = enuMode.MultiTesting Then
+            If goGlobals.Mode = enuMode.REAL_MODE Or goGlobals.Mode = enuMode.AUTO_MODE Then
                 If nOrderIndex >= 0 Then
                     If aoOrders(nOrderIndex).bMechanical = False Then
                         If nOrderIndex = nNumOrders - 1 Then
@@ -267,7 +267,7 @@ Partial Public Class CVotingSignals
                         End If
                         If bFullScore Then
                             Dim nSigExitRec As Integer
-                            nSigExitRec = oDP.GetPivotPointForDate(oDP.Date(nRec), IIf(aoOrders(nOrderIndex).bLong, enuPivotPointType.BullExit, enuPivotPointType.BearExit))
+                            nSigExitRec = oDP.GetPivotPointForDate(oDP.Date(nRec), IIf(aoOrders(nOrderIndex).bLong, enuPivotPointType.enuPeak, enuPivotPointType.enuValley))
                             If nSigExitRec >= aoOrders(nOrderIndex).nSigExitRec Then
                                 bFullScore = False
                             End If
@@ -367,20 +367,20 @@ Partial Public Class CVotingSignals
                 End If
                 oOrders.AddOrderData(oOrderData)
 
-                tStats.bthr = oOrders.AverageHitRate("", True, enuTradeTypes.All)
-                tStats.btapr = oOrders.AverageAPR("", True, enuTradeTypes.All)
-                tStats.btnp = oOrders.AverageNetProfitPctSymbol("", True, enuTradeTypes.All)
-                tStats.fBTAvgPerTrade = oOrders.AverageNetProfitPct("", True, enuTradeTypes.All)
-                tStats.btnl = oOrders.NumberofTrades("", True, enuTradeTypes.Long)
-                tStats.btns = oOrders.NumberofTrades("", True, enuTradeTypes.Short)
+                tStats.bthr = oOrders.AverageHitRate("", True, enuTradeTypes.enuBoth)
+                tStats.btapr = oOrders.AverageAPR("", True, enuTradeTypes.enuBoth)
+                tStats.btnp = oOrders.AverageNetProfitPctSymbol("", True, enuTradeTypes.enuBoth)
+                tStats.fBTAvgPerTrade = oOrders.AverageNetProfitPct("", True, enuTradeTypes.enuBoth)
+                tStats.btnl = oOrders.NumberofTrades("", True, enuTradeTypes.enuLongs)
+                tStats.btns = oOrders.NumberofTrades("", True, enuTradeTypes.enuShorts)
                 tStats.btnt = tStats.btnl + tStats.btns
-                tStats.btpl = oOrders.ProfitableTrades("", True, enuTradeTypes.Long)
-                tStats.btps = oOrders.ProfitableTrades("", True, enuTradeTypes.Short)
+                tStats.btpl = oOrders.ProfitableTrades("", True, enuTradeTypes.enuLongs)
+                tStats.btps = oOrders.ProfitableTrades("", True, enuTradeTypes.enuShorts)
                 tStats.btpt = tStats.btpl + tStats.btps
                 tStats.btsr = SignificanceRating(tStats.btnt, tStats.btpt)
-                tStats.bttdays = oOrders.NumberOfBarsInTrade("", True, enuTradeTypes.All)
+                tStats.bttdays = oOrders.NumberOfBarsInTrade("", True, enuTradeTypes.enuBoth)
                 Dim fSD As Single
-                fSD = oOrders.StandardDeviation("", True, enuTradeTypes.All)
+                fSD = oOrders.StandardDeviation("", True, enuTradeTypes.enuBoth)
                 If fSD <> 0 Then
                     ' This is the z-score of the per-trade result. For an average of 2, a
                     ' deviation of 4 and 16 trades it is 2 / 4 * 4 = 2. With zero deviation the
@@ -388,19 +388,19 @@ Partial Public Class CVotingSignals
                     tStats.btzs = tStats.fBTAvgPerTrade / fSD * Math.Sqrt(tStats.btnt)
                 End If
 
-                tStats.fthr = oOrders.AverageHitRate("", False, enuTradeTypes.All)
-                tStats.ftapr = oOrders.AverageAPR("", False, enuTradeTypes.All)
-                tStats.ftnp = oOrders.AverageNetProfitPctSymbol("", False, enuTradeTypes.All)
-                tStats.fFTAvgPerTrade = oOrders.AverageNetProfitPct("", False, enuTradeTypes.All)
-                tStats.ftnl = oOrders.NumberofTrades("", False, enuTradeTypes.Long)
-                tStats.ftns = oOrders.NumberofTrades("", False, enuTradeTypes.Short)
+                tStats.fthr = oOrders.AverageHitRate("", False, enuTradeTypes.enuBoth)
+                tStats.ftapr = oOrders.AverageAPR("", False, enuTradeTypes.enuBoth)
+                tStats.ftnp = oOrders.AverageNetProfitPctSymbol("", False, enuTradeTypes.enuBoth)
+                tStats.fFTAvgPerTrade = oOrders.AverageNetProfitPct("", False, enuTradeTypes.enuBoth)
+                tStats.ftnl = oOrders.NumberofTrades("", False, enuTradeTypes.enuLongs)
+                tStats.ftns = oOrders.NumberofTrades("", False, enuTradeTypes.enuShorts)
                 tStats.ftnt = tStats.ftnl + tStats.ftns
-                tStats.ftpl = oOrders.ProfitableTrades("", False, enuTradeTypes.Long)
-                tStats.ftps = oOrders.ProfitableTrades("", False, enuTradeTypes.Short)
+                tStats.ftpl = oOrders.ProfitableTrades("", False, enuTradeTypes.enuLongs)
+                tStats.ftps = oOrders.ProfitableTrades("", False, enuTradeTypes.enuShorts)
                 tStats.ftpt = tStats.ftpl + tStats.ftps
                 tStats.ftsr = SignificanceRating(tStats.ftnt, tStats.ftpt)
-                tStats.fttdays = oOrders.NumberOfBarsInTrade("", False, enuTradeTypes.All)
-                fSD = oOrders.StandardDeviation("", False, enuTradeTypes.All)
+                tStats.fttdays = oOrders.NumberOfBarsInTrade("", False, enuTradeTypes.enuBoth)
+                fSD = oOrders.StandardDeviation("", False, enuTradeTypes.enuBoth)
                 If fSD <> 0 Then
                     tStats.ftzs = tStats.fFTAvgPerTrade / fSD * Math.Sqrt(tStats.ftnt)
                 End If

@@ -73,7 +73,7 @@ Partial Public Class CVotingSignals
                     If (anSig(i) And 496) = 496 Then nLastDstRec += 1
                 End If
                 If anRec(i) >= nStartRec Then
-                    If PureSigSign(anSig(i)) <> enuSigSign.as_NoTrade Then
+                    If PureSigSign(anSig(i)) <> enuSigSign.enuNone Then
                         If anSig(i) And 496 Then
                             ' The bits are cleared on the first live signal at or past nStartRec,
                             ' and the following slot is zeroed. If that slot is past the end,
@@ -94,7 +94,7 @@ Partial Public Class CVotingSignals
             'matter how far after end date) where non-zero signals occur.
             For i = 0 To tSourceTrack.nNumSignals - 1
                 If tSourceTrack.anRec(i) >= nStartRec Then
-                    If PureSigSign(tSourceTrack.anSig(i)) <> enuSigSign.as_NoTrade Then
+                    If PureSigSign(tSourceTrack.anSig(i)) <> enuSigSign.enuNone Then
                         'Once we found the first signal replace beyond the starting position,
                         'we check to make sure that if there are exit signals in the voting
                         'line or the target track, that these signals are followed by existing
@@ -341,10 +341,10 @@ Partial Public Class CVotingSignals
                     If nRec > nLastRec OrElse (bSetPrevBarLine AndAlso nRec >= nLastRec) Then
                         If bSignalsOnly Then
                             Dim nSigSign As VelnoMex.modSignals.enuSigSign = VelnoMex.modSignals.SigSign(anSig(nIndex))
-                            If nSigSign <> enuSigSign.as_NoTrade Then
+                            If nSigSign <> enuSigSign.enuNone Then
                                 ' Signals-only mode keeps just the direction, written as 1 for buy
                                 ' or 2 for sell.
-                                SetSignal(anOPSig, anOPRec, TIIf(nSigSign = enuSigSign.as_Buy, 1, 2), nRec, nSigCount, 1, bSetPrevBarLine)
+                                SetSignal(anOPSig, anOPRec, TIIf(nSigSign = enuSigSign.enuLong, 1, 2), nRec, nSigCount, 1, bSetPrevBarLine)
                             End If
                         ElseIf bHasOPSignals AndAlso Not bOverwr Then
                             ' A held signal waits in slot nSigCount. Same-direction followers are
@@ -454,7 +454,7 @@ Partial Public Class CVotingSignals
                     ' A signal on this very bar reports its direction. One from an earlier bar
                     ' reports that a position is being carried.
                     If nSigRecNoEx = nDPRec Then
-                        tStats.sigOP = enuSigSign.as_Buy
+                        tStats.sigOP = enuSigSign.enuLong
                     ElseIf nSigRecNoEx < nDPRec Then
                         tStats.sigOP = SIG_TRADING_LONG
                     End If
@@ -466,7 +466,7 @@ Partial Public Class CVotingSignals
 
                     If nSigRecNoEx = nDPRec Then
                         If (nSig And 983040) = 50331648 Then
-                            tStats.sigOP = enuSigSign.as_Buy
+                            tStats.sigOP = enuSigSign.enuLong
                         Else
                             tStats.sigOP = 4096
                         End If
@@ -475,7 +475,7 @@ Partial Public Class CVotingSignals
             ElseIf nSig And 139266 Then
                 If (nSig And 196608) <> 0 AndAlso (nSig And 786432) = 0 AndAlso (nSig And 14336) = 0 Then
                     If nSigRecNoEx = nDPRec Then
-                        tStats.sigOP = enuSigSign.as_Sell
+                        tStats.sigOP = enuSigSign.enuShort
                     ElseIf nSigRecNoEx < nDPRec Then
                         tStats.sigOP = SIG_TRADING_SHORT
                     End If
@@ -486,7 +486,7 @@ Partial Public Class CVotingSignals
                     'strategy executes on the follow-up bar open
                     If nSigRecNoEx = nDPRec Then
                         If (nSig And 983040) = 50331648 Then
-                            tStats.sigOP = enuSigSign.as_Sell
+                            tStats.sigOP = enuSigSign.enuShort
                         Else
                             tStats.sigOP = 8192
                         End If
@@ -557,25 +557,25 @@ Partial Public Class CVotingSignals
             If (nSig And 69633) <> 0 AndAlso nSigNoEx = 0 Then
                 If (nSig And 196608) <> 0 AndAlso (nSig And 786432) = 0 AndAlso (nSig And 14336) = 0 Then
                     If nSigRecNoEx = nDPRec Then
-                        tStats.sig = enuSigSign.as_Buy
+                        tStats.sig = enuSigSign.enuLong
                     ElseIf nSigRecNoEx < nDPRec Then
                         tStats.sig = SIG_TRADING_LONG
                     End If
-                    tStats.SigType = enuSigSign.as_Buy
+                    tStats.SigType = enuSigSign.enuLong
                 Else
                     If nSigRecNoEx = nDPRec Then
                         If (nSig And 983040) = 50331648 Then
-                            tStats.sig = enuSigSign.as_Buy
+                            tStats.sig = enuSigSign.enuLong
                         Else
                             tStats.sig = 4096
                         End If
-                        tStats.SigType = enuSigSign.as_Buy
+                        tStats.SigType = enuSigSign.enuLong
                     End If
                 End If
             ElseIf (nSig And 139266) <> 0 AndAlso nSigNoEx = 0 Then
                 If (nSig And 196608) <> 0 AndAlso (nSig And 786432) = 0 AndAlso (nSig And 14336) = 0 Then
                     If nSigRecNoEx = nDPRec Then
-                        tStats.sig = enuSigSign.as_Sell
+                        tStats.sig = enuSigSign.enuShort
                     ElseIf nSigRecNoEx < nDPRec Then
                         tStats.sig = SIG_TRADING_SHORT
                     End If
@@ -583,7 +583,7 @@ Partial Public Class CVotingSignals
                 Else
                     If nSigRecNoEx = nDPRec Then
                         If (nSig And 983040) = 50331648 Then
-                            tStats.sig = enuSigSign.as_Sell
+                            tStats.sig = enuSigSign.enuShort
                         Else
                             tStats.sig = 8192
                         End If
@@ -597,15 +597,15 @@ Partial Public Class CVotingSignals
                 ' signals are tradable signals
                 If (nSig And 512) Then
                     tStats.sig = 512
-                    tStats.SigType = enuSigSign.as_Buy
+                    tStats.SigType = enuSigSign.enuLong
                 ElseIf (nSig And 1024) Then
                     tStats.sig = 1024
                     tStats.SigType = -1
                 ElseIf (nSig And 65536) = 65536 Then
-                    tStats.sig = enuSigSign.as_Buy
+                    tStats.sig = enuSigSign.enuLong
                     tStats.SigType = -1
                 ElseIf (nSig And 131072) = 131072 Then
-                    tStats.sig = enuSigSign.as_Sell
+                    tStats.sig = enuSigSign.enuShort
                     tStats.SigType = -1
                 ElseIf nSigRec > 0 Then
                     'Find the last open entry signal with ep vs token
@@ -614,7 +614,7 @@ Partial Public Class CVotingSignals
                         nSigTemp = anSig(i)
                         If (nSigTemp And 69633) Then
                             tStats.sig = SIG_TRADING_LONG
-                            tStats.SigType = enuSigSign.as_Buy
+                            tStats.SigType = enuSigSign.enuLong
                             Exit For
                         ElseIf (nSigTemp And 139266) Then
                             tStats.sig = SIG_TRADING_SHORT
@@ -660,7 +660,7 @@ Partial Public Class CVotingSignals
                 ' is set.
                 If tStats.DaysInSig = 0 And (nSig And 1048576) <> 0 And (nSig And 50331648) = 0 And Not bAllStrategies Then
                     Select Case tStats.SigType
-                        Case enuSigSign.as_Buy
+                        Case enuSigSign.enuLong
                             tStats.sig = 4096
                         Case -1
                             tStats.sig = 8192
@@ -688,10 +688,10 @@ Partial Public Class CVotingSignals
                     If anRec(nIndex) = nRec Then
                         Return SigSign(anSig(nIndex))
                     ElseIf anRec(nIndex) > nRec Then
-                        Return enuSigSign.as_NoTrade
+                        Return enuSigSign.enuNone
                     End If
                 Next
-                Return enuSigSign.as_NoTrade
+                Return enuSigSign.enuNone
             End Get
         End Property
 

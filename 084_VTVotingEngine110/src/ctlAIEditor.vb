@@ -159,7 +159,7 @@ Public Class ctlAIEditor
                 nRow = tdbAIEditor.SelectedRows.Item(0)
                 sTitle = "Input " & CStr(tdbAIEditor.Columns("#").CellValue(nRow))
                 sInput = New String() {Nothing, Nothing, sTitle}
-                mdelAddParam.Invoke(sInput, enuFieldType.Numerical, True, -1, 0, 1)
+                mdelAddParam.Invoke(sInput, enuFieldType.enuFieldTypeSingle, True, -1, 0, 1)
                 Exit Sub
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
@@ -201,7 +201,7 @@ Public Class ctlAIEditor
         Try
             ' Only genes after training check Signal edits here. In every other mode the cell
             ' value is taken as it stands by GetValues.
-            If mbPostTraining And mnAIType = enuAIType.Gene Then
+            If mbPostTraining And mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                 Dim sColumnName As String
 
                 sColumnName = e.Column.DataColumn.DataField
@@ -223,11 +223,11 @@ Public Class ctlAIEditor
                         oRowView = mdvAIEditor.Item(nRow)
                         nGene = oRowView.Item(0)
                         Select Case matInputs(nGene).nSignal
-                            Case enuAISignalType.Both
+                            Case modAITypes.enuAISignalType.enuBoth
                                 sMatInputValue = "Both"
-                            Case enuAISignalType.Long
+                            Case modAITypes.enuAISignalType.enuLong
                                 sMatInputValue = "Long"
-                            Case enuAISignalType.Short
+                            Case modAITypes.enuAISignalType.enuShort
                                 sMatInputValue = "Short"
                             Case Else
                                 sMatInputValue = "?"
@@ -243,9 +243,9 @@ Public Class ctlAIEditor
                                     RaiseEvent RemoveGeneFromKBs(nGene, sValue <> "Long")
                                     Select Case sValue
                                         Case "Long"
-                                            matInputs(nGene).nSignal = enuAISignalType.Long
+                                            matInputs(nGene).nSignal = modAITypes.enuAISignalType.enuLong
                                         Case "Short"
-                                            matInputs(nGene).nSignal = enuAISignalType.Short
+                                            matInputs(nGene).nSignal = modAITypes.enuAISignalType.enuShort
                                     End Select
                                     bUpdateGeneKBs = True
                                 Else
@@ -363,11 +363,11 @@ Public Class ctlAIEditor
                 ' and the inputs get new numbers at the end of the list. A Boolean or Measurement
                 ' that fails to compile is skipped, and the rest are still pasted.
                 Select Case tInput.nType
-                    Case enuAIMeasurementType.Boolean
+                    Case modAITypes.enuAIMeasurementType.enuBinary
                         AddBoolean(tInput, False, 0, False)
-                    Case enuAIMeasurementType.Measurement
+                    Case modAITypes.enuAIMeasurementType.enuContinuous
                         AddMeasurement(tInput, False, 0)
-                    Case enuAIMeasurementType.System, enuAIMeasurementType.Transform
+                    Case modAITypes.enuAIMeasurementType.enuSystemMeas, modAITypes.enuAIMeasurementType.enuContinuous
                         AddSystem(tInput, False, 0)
                 End Select
             Next tInputCopy
@@ -402,8 +402,8 @@ Public Class ctlAIEditor
             Dim tInput As TypeInput
             ' After training, gene inputs are added through AddGeneToKBs instead of the formula
             ' builder.
-            If mnAIType = enuAIType.Gene AndAlso mbPostTraining Then
-                RaiseEvent AddGeneToKBs(enuAIMeasurementType.Measurement)
+            If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm AndAlso mbPostTraining Then
+                RaiseEvent AddGeneToKBs(modAITypes.enuAIMeasurementType.enuContinuous)
             Else
                 nRows = mdtAIEditor.Rows.Count
                 frmFormula.Initialize(TL("Add Measurement Input " & nRows + 1), Editor.Enums.UserType.None)
@@ -443,8 +443,8 @@ Public Class ctlAIEditor
             Dim frmFormula As New VTVBA110.frmFormulaBuilder
             Dim nRows As Integer
             Dim tInput As TypeInput
-            If mnAIType = enuAIType.Gene AndAlso mbPostTraining Then
-                RaiseEvent AddGeneToKBs(enuAIMeasurementType.Boolean)
+            If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm AndAlso mbPostTraining Then
+                RaiseEvent AddGeneToKBs(modAITypes.enuAIMeasurementType.enuBinary)
             Else
                 nRows = mdtAIEditor.Rows.Count
                 frmFormula.Initialize(TL("Add Boolean Input " & nRows + 1), Editor.Enums.UserType.None)
@@ -484,8 +484,8 @@ Public Class ctlAIEditor
             Dim nInput As Integer
             Dim frmSystems As New frmAISystemSelection
             Dim tInput As TypeInput
-            If mnAIType = enuAIType.Gene AndAlso mbPostTraining Then
-                RaiseEvent AddGeneToKBs(enuAIMeasurementType.System)
+            If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm AndAlso mbPostTraining Then
+                RaiseEvent AddGeneToKBs(modAITypes.enuAIMeasurementType.enuSystemMeas)
             Else
                 frmSystems.Initialize(True)
                 If frmSystems.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -518,7 +518,7 @@ Public Class ctlAIEditor
             Dim frmSystem As frmAISystemSelection
             Dim sSymbol As String
             Dim tInput As TypeInput
-            If mnAIType = enuAIType.Gene AndAlso mbPostTraining Then
+            If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm AndAlso mbPostTraining Then
 
             Else
                 If tdbAIEditor.SelectedRows.Count = 1 Then
@@ -530,7 +530,7 @@ Public Class ctlAIEditor
                     ' directly. An empty cell becomes "".
                     sSymbol = IIf(Convert.IsDBNull(mdvAIEditor.Item(nRow)("Symbol")), "", mdvAIEditor.Item(nRow)("Symbol"))
                     Select Case tInput.nType
-                        Case enuAIMeasurementType.Boolean
+                        Case modAITypes.enuAIMeasurementType.enuBinary
                             frmFormula = New VTVBA110.frmFormulaBuilder
                             frmFormula.Initialize("Edit Boolean Input " & nRow + 1, Editor.Enums.UserType.None)
                             frmFormula.ShowSaveToLibraryButton = False
@@ -546,7 +546,7 @@ Public Class ctlAIEditor
                                 End If
                             End If
                             frmFormula.Dispose()
-                        Case enuAIMeasurementType.Measurement
+                        Case modAITypes.enuAIMeasurementType.enuContinuous
                             frmFormula = New VTVBA110.frmFormulaBuilder
                             frmFormula.Initialize("Edit Measurement Input " & nRow + 1, Editor.Enums.UserType.None)
                             frmFormula.ShowSaveToLibraryButton = False
@@ -560,7 +560,7 @@ Public Class ctlAIEditor
                                 End If
                             End If
                             frmFormula.Dispose()
-                        Case enuAIMeasurementType.Transform, enuAIMeasurementType.System
+                        Case modAITypes.enuAIMeasurementType.enuContinuous, modAITypes.enuAIMeasurementType.enuSystemMeas
                             frmSystem = New frmAISystemSelection
                             frmSystem.Initialize(tInput.sFormula, tInput.oSystem, tInput.nTolerance, sSymbol, False)
                             If frmSystem.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -622,16 +622,16 @@ Public Class ctlAIEditor
             InitData(colInputs, mbShowLong)
 
             Select Case mnAIType
-                Case enuAIType.Input
+                Case modAITypes.enuAIType.enuNeuralNetwork
                     sTitle = "Input"
-                Case enuAIType.Gene
+                Case modAITypes.enuAIType.enuGeneticAlgorithm
                     sTitle = IIf(bDataFilters, "Data Filter", "Gene")
                 Case Else
                     sTitle = "Variable"
             End Select
 
             ' Consensus shows the Condition column, so a wide Input column gives up 66 pixels.
-            If mnAIType = enuAIType.Consensus And tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Input").Width > 200 Then
+            If mnAIType = modAITypes.enuAIType.enuFuzzyLogic And tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Input").Width > 200 Then
                 tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Input").Width -= 66
             End If
 
@@ -639,7 +639,7 @@ Public Class ctlAIEditor
             cmdDelete.Visible = Not bDisplay
             cmdEdit.Visible = Not bDisplay And Not bPostTraining
             cmdAdd.Visible = Not bDisplay
-            cmdCondition.Visible = Not bDisplay And mnAIType = enuAIType.Consensus And Not bPostTraining
+            cmdCondition.Visible = Not bDisplay And mnAIType = modAITypes.enuAIType.enuFuzzyLogic And Not bPostTraining
 
             If bDataFilters Then
                 ' Data filters take no Measurement inputs, and their Req column reads "Use".
@@ -650,7 +650,7 @@ Public Class ctlAIEditor
             If bPostTraining Then
                 ' Edit is hidden after training, so the Add toolbar moves into its place.
                 ToolBar1.Location = New System.Drawing.Point(cmdEdit.Location.X, ToolBar1.Location.Y)
-                If mnAIType = enuAIType.Gene Then
+                If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                     tdbAIEditor.Splits(0).DisplayColumns("Req").Locked = True
                     tdbAIEditor.Splits(0).DisplayColumns("Req").AllowFocus = False
                 Else
@@ -673,7 +673,7 @@ Public Class ctlAIEditor
             End If
             ' The per-side disable box appears only for genes after training, and never in display
             ' mode.
-            chkDisable.Visible = Not bDisplay AndAlso bPostTraining AndAlso mnAIType = enuAIType.Gene
+            chkDisable.Visible = Not bDisplay AndAlso bPostTraining AndAlso mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm
             chkDisable.Enabled = (tdbAIEditor.SelectedRows.Count = 1)
             ' In strategy-finder mode the grid is only a picker: adding, editing, deleting and
             ' copy-paste are all disabled.
@@ -734,17 +734,17 @@ Public Class ctlAIEditor
                         matInputs(nInput).bDynamic = oRowView.Item("Dynamic")
                         sTemp = oRowView.Item("Signal")
                         If sTemp = "Both" Then
-                            matInputs(nInput).nSignal = enuAISignalType.Both
+                            matInputs(nInput).nSignal = modAITypes.enuAISignalType.enuBoth
                         ElseIf sTemp = "Long" Then
-                            matInputs(nInput).nSignal = enuAISignalType.Long
+                            matInputs(nInput).nSignal = modAITypes.enuAISignalType.enuLong
                         ElseIf sTemp = "Short" Then
-                            matInputs(nInput).nSignal = enuAISignalType.Short
+                            matInputs(nInput).nSignal = modAITypes.enuAISignalType.enuShort
                         End If
-                        If mnAIType = enuAIType.Gene AndAlso Not Convert.IsDBNull(oRowView.Item("Req")) Then
+                        If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm AndAlso Not Convert.IsDBNull(oRowView.Item("Req")) Then
                             matInputs(nInput).bRequired = oRowView.Item("Req")
                         End If
                         ' System inputs always leave here with nIndexSystemMeas -1.
-                        If matInputs(nInput).nType = enuAIMeasurementType.System Then matInputs(nInput).nIndexSystemMeas = -1
+                        If matInputs(nInput).nType = modAITypes.enuAIMeasurementType.enuSystemMeas Then matInputs(nInput).nIndexSystemMeas = -1
                     End If
                 Next nRow
                 ' Each input is keyed in the collection by its number.
@@ -759,7 +759,7 @@ Public Class ctlAIEditor
         CGrid.InitGrid(tdbAIEditor)
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("#").Locked = True
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Input").Locked = True
-        If mnAIType = enuAIType.Consensus Then
+        If mnAIType = modAITypes.enuAIType.enuFuzzyLogic Then
             tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Condition").Locked = True
             tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Input").Width -= CInt(tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Condition").Width * 0.6)
         Else
@@ -772,7 +772,7 @@ Public Class ctlAIEditor
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Dynamic").AllowFocus = Not mbDisplay
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Signal").Locked = mbDisplay
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Signal").AllowFocus = Not mbDisplay
-        If mnAIType = enuAIType.Gene Then
+        If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
             tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Req").Locked = mbDisplay
             tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Req").AllowFocus = Not mbDisplay
         Else
@@ -786,7 +786,7 @@ Public Class ctlAIEditor
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("BinsSize").Visible = False
         tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Custom").Visible = False
 
-        If mnAIType = enuAIType.Variable Then
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
             tdbAIEditor.Splits.Item(0).DisplayColumns.Item("Signal").Visible = False
         End If
 
@@ -804,7 +804,7 @@ Public Class ctlAIEditor
         If Not mbDisplay Then
             ' Row selection through CGrid exists only when the grid is editable; display mode
             ' turns selection off.
-            moGridAIEditor = New CGrid(tdbAIEditor, CGrid.enuMultiSelect.AllCells, False)
+            moGridAIEditor = New CGrid(tdbAIEditor, CGrid.enuMultiSelect.enuMultiSelectExtended, False)
             tdbAIEditor.AllowRowSelect = True
         Else
             tdbAIEditor.MultiSelect = C1.Win.C1TrueDBGrid.MultiSelectEnum.None
@@ -816,19 +816,19 @@ Public Class ctlAIEditor
 
         mdtAIEditor.Columns.Add("Number", Type.GetType("System.Int16"))
         mdtAIEditor.Columns.Add("Input", Type.GetType("System.String"))
-        If mnAIType = enuAIType.Consensus Then
+        If mnAIType = modAITypes.enuAIType.enuFuzzyLogic Then
             mdtAIEditor.Columns.Add("Condition", Type.GetType("System.String"))
         End If
         mdtAIEditor.Columns.Add("Symbol", Type.GetType("System.String"))
         mdtAIEditor.Columns.Add("Timeframe", Type.GetType("System.String"))
         mdtAIEditor.Columns.Add("Dynamic", Type.GetType("System.Boolean"))
         mdtAIEditor.Columns.Add("Signal", Type.GetType("System.String"))
-        If mnAIType = enuAIType.Gene Then
+        If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
             mdtAIEditor.Columns.Add("Req", Type.GetType("System.Boolean"))
             mdtAIEditor.Columns.Add("DisabledLong", Type.GetType("System.Boolean"))
             mdtAIEditor.Columns.Add("DisabledShort", Type.GetType("System.Boolean"))
         End If
-        If mnAIType = enuAIType.Variable Then
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
             mdtAIEditor.Columns.Add("Method", Type.GetType("System.Int16"))
             mdtAIEditor.Columns.Add("BinsSamples", Type.GetType("System.Int16"))
             mdtAIEditor.Columns.Add("Min", Type.GetType("System.Single"))
@@ -888,7 +888,7 @@ Public Class ctlAIEditor
                 ' Outside post-training every input is shown. After training, Both inputs are
                 ' always shown, and Long or Short inputs appear only when mbShowLong selects their
                 ' side. Row positions then stop matching matInputs slots.
-                If Not (mbPostTraining AndAlso tInput.nSignal <> enuAISignalType.Both) Or ((mbShowLong And tInput.nSignal = enuAISignalType.Long) Or (Not mbShowLong And tInput.nSignal = enuAISignalType.Short)) Then
+                If Not (mbPostTraining AndAlso tInput.nSignal <> modAITypes.enuAISignalType.enuBoth) Or ((mbShowLong And tInput.nSignal = modAITypes.enuAISignalType.enuLong) Or (Not mbShowLong And tInput.nSignal = modAITypes.enuAISignalType.enuShort)) Then
                     oRowView = mdvAIEditor.AddNew()
                     ' Number is the matInputs slot, and the view is sorted on it.
                     oRowView.Item("Number") = nInput
@@ -913,24 +913,24 @@ Public Class ctlAIEditor
                         If tInput.nTolerance > 0 Then sFormula &= "[" & tInput.nTolerance & "]"
                     End If
                     oRowView.Item("Input") = sFormula
-                    If mnAIType = enuAIType.Consensus Then
+                    If mnAIType = modAITypes.enuAIType.enuFuzzyLogic Then
                         oRowView.Item("Condition") = tInput.sCondition
                     End If
                     oRowView.Item("Symbol") = tInput.sSymbol
                     oRowView.Item("Timeframe") = TimeframeToString(tInput.nTimeframe)
                     oRowView.Item("Dynamic") = tInput.bDynamic
                     Select Case tInput.nSignal
-                        Case enuAISignalType.Both
+                        Case modAITypes.enuAISignalType.enuBoth
                             oRowView.Item("Signal") = "Both"
-                        Case enuAISignalType.Long
+                        Case modAITypes.enuAISignalType.enuLong
                             oRowView.Item("Signal") = "Long"
-                        Case enuAISignalType.Short
+                        Case modAITypes.enuAISignalType.enuShort
                             oRowView.Item("Signal") = "Short"
                     End Select
-                    If mnAIType = enuAIType.Gene Then
+                    If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                         oRowView.Item("Req") = tInput.bRequired
                     End If
-                    If mnAIType = enuAIType.Variable Then
+                    If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
                         oRowView.Item("Method") = tInput.tBinSettings.nBinningMethod
                         oRowView.Item("BinsSamples") = tInput.tBinSettings.nNumBinsSamples
                         oRowView.Item("Min") = tInput.tBinSettings.fMinBin
@@ -1049,7 +1049,7 @@ Public Class ctlAIEditor
         Dim i As Integer
         Dim oRowView As DataRowView = Nothing
         If Not bEdit Then
-            tInput.nType = enuAIMeasurementType.System
+            tInput.nType = modAITypes.enuAIMeasurementType.enuSystemMeas
             ' A new input takes Number one past the current last slot. The row is written before
             ' matInputs grows.
             oRowView = mdvAIEditor.AddNew
@@ -1092,17 +1092,17 @@ Public Class ctlAIEditor
             oRowView.Item("Timeframe") = TimeframeToString(tInput.nTimeframe)
             oRowView.Item("Dynamic") = tInput.bDynamic
             Select Case tInput.nSignal
-                Case enuAISignalType.Long
+                Case modAITypes.enuAISignalType.enuLong
                     oRowView.Item("Signal") = "Long"
-                Case enuAISignalType.Short
+                Case modAITypes.enuAISignalType.enuShort
                     oRowView.Item("Signal") = "Short"
                 Case Else
                     oRowView.Item("Signal") = "Both"
             End Select
-            If mnAIType = enuAIType.Gene Then
+            If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                 oRowView.Item("Req") = tInput.bRequired
             End If
-            If mnAIType = enuAIType.Variable Then
+            If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
                 oRowView.Item("Method") = tInput.tBinSettings.nBinningMethod
                 oRowView.Item("BinsSamples") = tInput.tBinSettings.nNumBinsSamples
                 oRowView.Item("Min") = tInput.tBinSettings.fMinBin
@@ -1143,18 +1143,18 @@ Public Class ctlAIEditor
         ' Newlines become spaces because the formula is saved as a single "Return <formula>"
         ' statement.
         tInput.sFormula = tInput.sFormula.Replace(ControlChars.NewLine, " ")
-        If mnAIType = enuAIType.Variable Then
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_Bin_Setup, msProject)
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_AI_Setup, msProject)
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFloatFunc, msProject)
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuBoolFunc, msProject)
 
-            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.eGeneticAlgo_AI_Setup, msProject, sScriptName, "Return " & tInput.sFormula, True)
+            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.enuBoolFunc, msProject, sScriptName, "Return " & tInput.sFormula, True)
             ' Variable inputs are compiled against the binning project only, while the other types
             ' compile the whole project.
-            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.eGeneticAlgoBinning, msProject, False, False, False, False, Date.MinValue, sError)
+            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, msProject, False, False, False, False, Date.MinValue, sError)
         Else
-            If bEdit Then VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eVoteInputs, msProject)
-            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.eVoteInputs, msProject, sScriptName, "Return " & tInput.sFormula, True)
-            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.eAll, msProject, False, False, False, False, Date.MinValue, sError)
+            If bEdit Then VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFloatFunc, msProject)
+            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, msProject, sScriptName, "Return " & tInput.sFormula, True)
+            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAll, msProject, False, False, False, False, Date.MinValue, sError)
         End If
 
         ' A compile counts as failed only when it returns non-blank error text. On failure no row
@@ -1163,7 +1163,7 @@ Public Class ctlAIEditor
         bError = (Not sError Is Nothing) AndAlso (sError.Trim.Length > 0)
         If bError Then
             asErrors = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sError)
-            VTVBA110.CIDE.DeleteFailedScripts(asErrors, enumVBAScriptType.eVoteInputs, msProject)
+            VTVBA110.CIDE.DeleteFailedScripts(asErrors, enumVBAScriptType.enuFloatFunc, msProject)
             sFile = VTVBA110.CIDE.ConvertErrorMsgIntoString(asErrors, False, True, msProject)
             MsgBox(TL("This measurement input has compiling errors: %1", ControlChars.NewLine & sFile & ControlChars.NewLine), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Compile error"))
         Else
@@ -1180,11 +1180,11 @@ Public Class ctlAIEditor
                 matInputs(nRow + 1) = tInput
             Else
                 tInput.nTolerance = -1
-                tInput.nType = enuAIMeasurementType.Measurement
+                tInput.nType = modAITypes.enuAIMeasurementType.enuContinuous
                 oRowView = mdvAIEditor.AddNew()
                 oRowView.Item("Number") = nInput + 1
                 oRowView.Item("Input") = tInput.sFormula
-                If mnAIType = enuAIType.Consensus Then
+                If mnAIType = modAITypes.enuAIType.enuFuzzyLogic Then
                     oRowView.Item("Condition") = tInput.sCondition
                 End If
 
@@ -1196,17 +1196,17 @@ Public Class ctlAIEditor
                 oRowView.Item("Timeframe") = TimeframeToString(tInput.nTimeframe)
                 oRowView.Item("Dynamic") = tInput.bDynamic
                 Select Case tInput.nSignal
-                    Case enuAISignalType.Long
+                    Case modAITypes.enuAISignalType.enuLong
                         oRowView.Item("Signal") = "Long"
-                    Case enuAISignalType.Short
+                    Case modAITypes.enuAISignalType.enuShort
                         oRowView.Item("Signal") = "Short"
                     Case Else
                         oRowView.Item("Signal") = "Both"
                 End Select
-                If mnAIType = enuAIType.Gene Then
+                If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                     oRowView.Item("Req") = tInput.bRequired
                 End If
-                If mnAIType = enuAIType.Variable Then
+                If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
                     oRowView.Item("Method") = tInput.tBinSettings.nBinningMethod
                     oRowView.Item("BinsSamples") = tInput.tBinSettings.nNumBinsSamples
                     oRowView.Item("Min") = tInput.tBinSettings.fMinBin
@@ -1223,10 +1223,10 @@ Public Class ctlAIEditor
         End If
         ' The script is deleted whether or not it compiled. The accepted formula text is kept only
         ' in matInputs and the grid.
-        If mnAIType = enuAIType.Variable Then
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_AI_Setup, msProject)
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuBoolFunc, msProject)
         Else
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eVoteInputs, msProject)
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFloatFunc, msProject)
         End If
         Return Not bError
     End Function
@@ -1234,7 +1234,7 @@ Public Class ctlAIEditor
     Private Sub cmdCondition_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCondition.Click
         Dim sNativeExceptionInfo As String = String.Empty
         Try
-            If mnAIType <> enuAIType.Consensus Then Exit Sub
+            If mnAIType <> modAITypes.enuAIType.enuFuzzyLogic Then Exit Sub
 
             Dim nRow As Integer
             Dim oFForm As VTVBA110.frmFormulaBuilder
@@ -1313,19 +1313,19 @@ Public Class ctlAIEditor
             tInput.sFormula = tInput.sFormula.Replace(ControlChars.NewLine, " ")
             sFormula = tInput.sFormula
         End If
-        If mnAIType = enuAIType.Variable Then
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_Bin_Setup, msProject)
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_AI_Setup, msProject)
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFloatFunc, msProject)
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuBoolFunc, msProject)
 
-            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.eGeneticAlgo_Bin_Setup, msProject, sScriptName, "Return " & sFormula, True)
-            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.eGeneticAlgoBinning, msProject, False, False, False, False, Date.MinValue, sError)
+            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, msProject, sScriptName, "Return " & sFormula, True)
+            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileStrategies, msProject, False, False, False, False, Date.MinValue, sError)
         Else
             If bEdit Then
-                VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eVoteFilter, msProject)
+                VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFilter, msProject)
             End If
 
-            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.eVoteFilter, msProject, sScriptName, "Return " & sFormula, True)
-            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.eAll, msProject, False, False, False, False, Date.MinValue, sError)
+            sDummy = VTVBA110.CIDE.SaveScript(enumVBAScriptType.enuFilter, msProject, sScriptName, "Return " & sFormula, True)
+            VTVBA110.CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAll, msProject, False, False, False, False, Date.MinValue, sError)
         End If
 
         ' A compile counts as failed only when it returns non-blank error text. On failure no row
@@ -1333,7 +1333,7 @@ Public Class ctlAIEditor
         bError = (Not sError Is Nothing) AndAlso (sError.Trim.Length > 0)
         If bError Then
             asErrors = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sError)
-            VTVBA110.CIDE.DeleteFailedScripts(asErrors, enumVBAScriptType.eVoteFilter, msProject)
+            VTVBA110.CIDE.DeleteFailedScripts(asErrors, enumVBAScriptType.enuFilter, msProject)
             sFile = VTVBA110.CIDE.ConvertErrorMsgIntoString(asErrors, False, True, msProject)
             MsgBox(TL("This boolean input has compiling errors: %1", ControlChars.NewLine & sFile & ControlChars.NewLine), MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, TL("Compile error"))
         Else
@@ -1342,7 +1342,7 @@ Public Class ctlAIEditor
             If bEdit Then
                 oRowView = mdvAIEditor.Item(nRow)
                 oRowView.Item("Input") = tInput.sFormula
-                If mnAIType = enuAIType.Consensus Then
+                If mnAIType = modAITypes.enuAIType.enuFuzzyLogic Then
                     oRowView.Item("Condition") = tInput.sCondition
                 End If
                 If tInput.sSymbol Is Nothing Then
@@ -1354,7 +1354,7 @@ Public Class ctlAIEditor
                 matInputs(nRow + 1) = tInput
             Else
                 tInput.nTolerance = -1
-                tInput.nType = enuAIMeasurementType.Boolean
+                tInput.nType = modAITypes.enuAIMeasurementType.enuBinary
                 oRowView = mdvAIEditor.AddNew()
                 oRowView.Item("Number") = nInput + 1
                 oRowView.Item("Input") = tInput.sFormula
@@ -1366,17 +1366,17 @@ Public Class ctlAIEditor
                 oRowView.Item("Timeframe") = TimeframeToString(tInput.nTimeframe)
                 oRowView.Item("Dynamic") = tInput.bDynamic
                 Select Case tInput.nSignal
-                    Case enuAISignalType.Long
+                    Case modAITypes.enuAISignalType.enuLong
                         oRowView.Item("Signal") = "Long"
-                    Case enuAISignalType.Short
+                    Case modAITypes.enuAISignalType.enuShort
                         oRowView.Item("Signal") = "Short"
                     Case Else
                         oRowView.Item("Signal") = "Both"
                 End Select
-                If mnAIType = enuAIType.Gene Then
+                If mnAIType = modAITypes.enuAIType.enuGeneticAlgorithm Then
                     oRowView.Item("Req") = tInput.bRequired
                 End If
-                If mnAIType = enuAIType.Variable Then
+                If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
                     oRowView.Item("Method") = tInput.tBinSettings.nBinningMethod
                     oRowView.Item("BinsSamples") = tInput.tBinSettings.nNumBinsSamples
                     oRowView.Item("Min") = tInput.tBinSettings.fMinBin
@@ -1391,10 +1391,10 @@ Public Class ctlAIEditor
             End If
             RaiseEvent AddNewInput()
         End If
-        If mnAIType = enuAIType.Variable Then
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eGeneticAlgo_Bin_Setup, msProject)
+        If mnAIType = modAITypes.enuAIType.enuNeuralNetwork Then
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFloatFunc, msProject)
         Else
-            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.eVoteFilter, msProject)
+            VTVBA110.CIDE.DeleteScript(sScriptName, enumVBAScriptType.enuFilter, msProject)
         End If
         Return Not bError
     End Function
@@ -1559,10 +1559,10 @@ Public Class ctlAIEditor
                 ' before this one shifts the later ones down a slot, so after one removal input 4
                 ' sits in slot 3. An input that was Both only loses a side and keeps its slot.
                 nInput = anInputList(nCount) - nRemoved
-                If matInputs(nInput).nSignal = enuAISignalType.Both Then
+                If matInputs(nInput).nSignal = modAITypes.enuAISignalType.enuBoth Then
                     ' Removing the long side of a Both input leaves it Short, and removing the
                     ' short side leaves it Long.
-                    matInputs(nInput).nSignal = IIf(bLong, enuAISignalType.Short, enuAISignalType.Long)
+                    matInputs(nInput).nSignal = IIf(bLong, modAITypes.enuAISignalType.enuShort, modAITypes.enuAISignalType.enuLong)
                 Else
                     nNewInput = matInputs.Length - 1
                     ' The end bound is read from nNewInput before the loop reuses it as the

@@ -78,7 +78,7 @@ Friend Class ctlAIStats
         tdbStatistics.Splits(0).DisplayColumns("St Dev").Locked = True
         tdbStatistics.Splits(0).DisplayColumns("Samples").Locked = True
 
-        moGridStatistics = New VelnoMex.CGrid(tdbStatistics, VelnoMex.CGrid.enuMultiSelect.Simple, False)
+        moGridStatistics = New VelnoMex.CGrid(tdbStatistics, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, False)
 
         tdbStatistics.AllowRowSelect = True
 

@@ -84,13 +84,13 @@ Friend Class ctlAITarget
 
         ' For any other Term value, no option is checked; GetValues then leaves Term as it was.
         Select Case oStopNPP.Term
-            Case enuTerm.Short
+            Case enuTerm.enuTermShort
                 optTermShort.Checked = True
 
-            Case enuTerm.Medium
+            Case enuTerm.enuTermMedium
                 optTermMedium.Checked = True
 
-            Case enuTerm.Long
+            Case enuTerm.enuTermLong
                 optTermLong.Checked = True
 
         End Select
@@ -153,11 +153,11 @@ Friend Class ctlAITarget
         ' checked, Term is not assigned.
         Select Case True
             Case optTermShort.Checked
-                oStopNPP.Term = enuTerm.Short
+                oStopNPP.Term = enuTerm.enuTermShort
             Case optTermMedium.Checked
-                oStopNPP.Term = enuTerm.Medium
+                oStopNPP.Term = enuTerm.enuTermMedium
             Case optTermLong.Checked
-                oStopNPP.Term = enuTerm.Long
+                oStopNPP.Term = enuTerm.enuTermLong
         End Select
 
         'Fitness criteria
@@ -232,17 +232,17 @@ Friend Class ctlAITarget
 
         ' The "Return " prefix means the box must hold a single expression. The script name is the
         ' base name plus "Long" or "Short", so the two sides never overwrite each other.
-        sTarget = CIDE.SaveScript(enumVBAScriptType.VBAScriptTargetMeasure, msProject, msVBABaseName & sWhat, "Return " & sSource, True)
+        sTarget = CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, msProject, msVBABaseName & sWhat, "Return " & sSource, True)
 
         ' This compiles every script in the project, not just the one saved above.
-        CIDE.GetInstance.Compile(enuVBACompileProject.eAllVBAScripts, msProject, False, False, False, True, Date.MinValue, sCompileError)
+        CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAll, msProject, False, False, False, True, Date.MinValue, sCompileError)
 
         ' A Nothing or whitespace-only error string counts as success.
         If Not sCompileError Is Nothing AndAlso sCompileError.Trim.Length > 0 Then
             oErrors = CIDE.GetFailedFileVBAErrorMsg(sCompileError)
             ' Scripts that failed to compile are removed, but the text stays in the box for
             ' correction.
-            CIDE.DeleteFailedScripts(oErrors, enumVBAScriptType.VBAScriptTargetMeasure, msProject)
+            CIDE.DeleteFailedScripts(oErrors, enumVBAScriptType.enuFloatFunc, msProject)
             sErrors = CIDE.ConvertErrorMsgIntoString(oErrors, False, True, "AI")
             ' The side name is part of the translation key, so "Long" and "Short" are looked up as
             ' separate messages.
@@ -274,19 +274,19 @@ Friend Class ctlAITarget
 
             If bLong Then
                 txtVBATargetLong.Text = fdlg.FormulaText
-                sTarget = CIDE.SaveScript(enumVBAScriptType.VBAScriptTargetMeasure, msProject, msVBABaseName & sWhat, "Return " & txtVBATargetLong.Text, True)
+                sTarget = CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, msProject, msVBABaseName & sWhat, "Return " & txtVBATargetLong.Text, True)
             Else
                 txtVBATargetShort.Text = fdlg.FormulaText
-                sTarget = CIDE.SaveScript(enumVBAScriptType.VBAScriptTargetMeasure, msProject, msVBABaseName & sWhat, "Return " & txtVBATargetShort.Text, True)
+                sTarget = CIDE.SaveScript(enumVBAScriptType.enuFloatFunc, msProject, msVBABaseName & sWhat, "Return " & txtVBATargetShort.Text, True)
             End If
 
             'Compile it
-            CIDE.GetInstance.Compile(enuVBACompileProject.eAllVBAScripts, msProject, False, False, False, True, Date.MinValue, sCompileError)
+            CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAll, msProject, False, False, False, True, Date.MinValue, sCompileError)
 
             ' A compile error is reported but does not undo the new text in the box.
             If Not sCompileError Is Nothing AndAlso sCompileError.Trim.Length > 0 Then
                 oErrors = CIDE.GetFailedFileVBAErrorMsg(sCompileError)
-                CIDE.DeleteFailedScripts(oErrors, enumVBAScriptType.VBAScriptTargetMeasure, msProject)
+                CIDE.DeleteFailedScripts(oErrors, enumVBAScriptType.enuFloatFunc, msProject)
                 sErrors = CIDE.ConvertErrorMsgIntoString(oErrors, False, True, "AI")
 
                 MsgBox(TL("The target has compiling errors: %1", vbCrLf & sErrors & vbCrLf), MsgBoxStyle.Exclamation, TL("Compile error"))
@@ -425,7 +425,7 @@ Friend Class ctlAITarget
             If mdelAddParam IsNot Nothing Then
                 Dim sFields() As String = {Nothing, Nothing, "Target Calculation"}
 
-                mdelAddParam(sFields, enuFieldType.ftDropDown, False, 0, 6, 1)
+                mdelAddParam(sFields, enuFieldType.enuFieldTypeLong, False, 0, 6, 1)
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackTrace, True)
@@ -439,7 +439,7 @@ Friend Class ctlAITarget
             If mdelAddParam IsNot Nothing Then
                 Dim sFields() As String = {Nothing, Nothing, "Target"}
 
-                mdelAddParam(sFields, enuFieldType.ftDropDown, False, 0, 2, 1)
+                mdelAddParam(sFields, enuFieldType.enuFieldTypeLong, False, 0, 2, 1)
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackTrace, True)
@@ -453,7 +453,7 @@ Friend Class ctlAITarget
             If mdelAddParam IsNot Nothing Then
                 Dim sFields() As String = {Nothing, Nothing, "Target Number of Bars"}
 
-                mdelAddParam(sFields, enuFieldType.ftDropDown, False, 0, 0, 0)
+                mdelAddParam(sFields, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackTrace, True)
@@ -467,7 +467,7 @@ Friend Class ctlAITarget
             If mdelAddParam IsNot Nothing Then
                 Dim sFields() As String = {Nothing, Nothing, "Target NPP Term"}
 
-                mdelAddParam(sFields, enuFieldType.ftDropDown, False, 0, 2, 1)
+                mdelAddParam(sFields, enuFieldType.enuFieldTypeLong, False, 0, 2, 1)
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackTrace, True)

@@ -61,9 +61,9 @@ Friend Class ctlAdvisorFiltering
             End If
             ' The CutoffType range widens from 0-1 to 0-2 only when the AI option is enabled.
             If optAIScore.Enabled Then
-                mdelAddParam.Invoke({Nothing, Nothing, "CutoffType"}, enuFieldType.Combo_Required, True, 0, 2, 1)
+                mdelAddParam.Invoke({Nothing, Nothing, "CutoffType"}, enuFieldType.enuFieldTypeLong, True, 0, 2, 1)
             Else
-                mdelAddParam.Invoke({Nothing, Nothing, "CutoffType"}, enuFieldType.Combo_Required, True, 0, 1, 1)
+                mdelAddParam.Invoke({Nothing, Nothing, "CutoffType"}, enuFieldType.enuFieldTypeLong, True, 0, 1, 1)
             End If
         Catch ex As Exception When FilterNativeException(
                 System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProc)
@@ -89,7 +89,7 @@ Friend Class ctlAdvisorFiltering
         Try
             If Not mdelAddParam Is Nothing Then
                 ' The 0 to 100 range matches the limits checked in ValidateInput.
-                mdelAddParam.Invoke({Nothing, Nothing, "MinAdvisor"}, enuFieldType.NumericUp, False, 0, 100, 10)
+                mdelAddParam.Invoke({Nothing, Nothing, "MinAdvisor"}, enuFieldType.enuFieldTypeLong, False, 0, 100, 10)
             End If
         Catch ex As Exception When FilterNativeException(
                 System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProc)

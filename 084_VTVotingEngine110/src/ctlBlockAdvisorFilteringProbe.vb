@@ -17,12 +17,12 @@ Friend Class ctlBlockAdvisorFilteringProbe
         ' was replaced.
         Dim nSignalScore As Integer = Integer.MinValue
         Dim nCurPeriod As New CPeriod(oDP.Periodicity, oDP.Compression)
-        Dim nSign As enuSigSign = enuSigSign.None
+        Dim nSign As enuSigSign = enuSigSign.enuNone
         With New CVotingSignals.TypeTrack(oSignals, nCurPeriod)
-            nSign = .This(nRec)
-            If nSign = enuSigSign.Long Then
+            nSign = .Signal(nRec)
+            If nSign = enuSigSign.enuLong Then
                 nSignalScore = .Long(nRec)
-            ElseIf nSign = enuSigSign.Short Then
+            ElseIf nSign = enuSigSign.enuShort Then
                 nSignalScore = .Short(nRec)
             Else
                 ' With no direction, the long score is shown unless it is zero, in which case the
@@ -40,13 +40,13 @@ Friend Class ctlBlockAdvisorFilteringProbe
         Else
             ' A method not listed below leaves the text without a method name before the value.
             lblAdvisorCutoff.Text = TL("Optimize advisor cutoff using") & " "
-            If nOptMethod = enuCalculationType.ProfitFactor Then
+            If nOptMethod = enuCalculationType.enuCalculationTypeAPR Then
                 lblAdvisorCutoff.Text &= TL("APR")
-            ElseIf nOptMethod = enuCalculationType.HitRate Then
+            ElseIf nOptMethod = enuCalculationType.enuCalculationTypeHitRate Then
                 lblAdvisorCutoff.Text &= TL("Hit Rate")
-            ElseIf nOptMethod = enuCalculationType.NetProfit Then
+            ElseIf nOptMethod = enuCalculationType.enuCalculationTypeNetProfit Then
                 lblAdvisorCutoff.Text &= TL("Net Profit")
-            ElseIf nOptMethod = enuCalculationType.ProfitPerTrade Then
+            ElseIf nOptMethod = enuCalculationType.enuCalculationTypeAvgPerTrade Then
                 lblAdvisorCutoff.Text &= TL("Profit per Trade")
             End If
             ' For example, 37.456 is shown as 37.46.
@@ -54,14 +54,14 @@ Friend Class ctlBlockAdvisorFilteringProbe
         End If
         If Not nSignalScore = Integer.MinValue Then lblAdvisorCutoff.Text &= " (" & nSignalScore & " " & TL("Actual") & ")"
         'Load picture
-        If nSign = enuSigSign.Long Then
+        If nSign = enuSigSign.enuLong Then
             With New VTVotingEngineResource110.VotingEngineResource
                 ' This name must match the embedded resource exactly. A missing resource returns
                 ' Nothing, and Image.FromStream then throws.
                 Dim str As IO.Stream = .GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
                 picAdvisorCutoff.Image = Image.FromStream(str)
             End With
-        ElseIf nSign = enuSigSign.Short Then
+        ElseIf nSign = enuSigSign.enuShort Then
             With New VTVotingEngineResource110.VotingEngineResource
                 Dim str As IO.Stream = .GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
                 picAdvisorCutoff.Image = Image.FromStream(str)

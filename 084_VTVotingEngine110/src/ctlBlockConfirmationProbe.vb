@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ZenveLor
 Imports C1.Win.C1TrueDBGrid
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.IO
 Imports VelnoMex
 Imports VelnoMex.modSignals
@@ -46,7 +46,7 @@ Friend Class ctlBlockConfirmationProbe
             ' nToleranceAfter through nRec wins, because later matches overwrite earlier ones. The
             ' early exit assumes anRec is ascending. If nothing matches, nFirstRec stays nRec and
             ' oLastGroupSignal stays NoSignal.
-            If (oTrack.anRec(iRec) <= nRec) And (oTrack.anRec(iRec) >= (nRec - nToleranceAfter)) And (SigSign(oTrack.anSig(iRec)) <> modSignals.enuSigSign.NoSignal) Then
+            If (oTrack.anRec(iRec) <= nRec) And (oTrack.anRec(iRec) >= (nRec - nToleranceAfter)) And (SigSign(oTrack.anSig(iRec)) <> modSignals.enuSigSign.enuNone) Then
                 nFirstRec = CInt(oTrack.anRec(iRec))
                 oLastGroupSignal = SigSign(oTrack.anSig(iRec))
 
@@ -69,13 +69,13 @@ Friend Class ctlBlockConfirmationProbe
         ' Rows 0 and 1 are Result and Signal, and source rows start at 2.
         oRow = moSystemsData.NewRow()
         oRow.Item(0) = "Result"
-        If oVotedSignal = modSignals.enuSigSign.Long Then
+        If oVotedSignal = modSignals.enuSigSign.enuLong Then
             oRow.Item(tdbConfirm.Columns.Count - 1) = 1
-        ElseIf oVotedSignal = modSignals.enuSigSign.Short Then
+        ElseIf oVotedSignal = modSignals.enuSigSign.enuShort Then
             oRow.Item(tdbConfirm.Columns.Count - 1) = -1
         End If
         ' X in Result means the group fired but the vote did not.
-        If (oLastGroupSignal <> modSignals.enuSigSign.NoSignal) And (oVotedSignal = modSignals.enuSigSign.NoSignal) Then
+        If (oLastGroupSignal <> modSignals.enuSigSign.enuNone) And (oVotedSignal = modSignals.enuSigSign.enuNone) Then
             oRow.Item(tdbConfirm.Columns.Count - 1) = 2
         End If
 
@@ -83,13 +83,13 @@ Friend Class ctlBlockConfirmationProbe
 
         oRow = moSystemsData.NewRow()
         oRow.Item(0) = "Signal"
-        If oLastGroupSignal = modSignals.enuSigSign.Long Then
+        If oLastGroupSignal = modSignals.enuSigSign.enuLong Then
             ' Columns.Count includes the System column, so this is nFirstRec's column. Example: 7
             ' columns, nRec 100, nFirstRec 97 gives column 3, record 97. It needs SetupGridColumns
             ' to have bound the grid first.
             oRow.Item(tdbConfirm.Columns.Count - (nRec - nFirstRec + 1)) = 1
         End If
-        If oLastGroupSignal = modSignals.enuSigSign.Short Then
+        If oLastGroupSignal = modSignals.enuSigSign.enuShort Then
             oRow.Item(tdbConfirm.Columns.Count - (nRec - nFirstRec + 1)) = -1
         End If
         moSystemsData.Rows.Add(oRow)
@@ -134,7 +134,7 @@ Friend Class ctlBlockConfirmationProbe
             oRow(0) = oTrack.sSystem
 
             Dim nColIndex As Integer = 0
-            Dim oSig As VelnoMex.modSignals.enuSigSign = enuSigSign.NoSignal
+            Dim oSig As VelnoMex.modSignals.enuSigSign = enuSigSign.enuNone
             ' Only the last in-window signal of a track is kept, so each track adds at most one
             ' long or short. bSigOnNRec is set by any signal on nRec, even outside the sign
             ' checks.
@@ -152,11 +152,11 @@ Friend Class ctlBlockConfirmationProbe
                 End If
             Next iSig
 
-            If oSig = modSignals.enuSigSign.Short Then
+            If oSig = modSignals.enuSigSign.enuShort Then
                 oRow(nColIndex) = -1
                 nShorts = nShorts + 1
             End If
-            If oSig = modSignals.enuSigSign.Long Then
+            If oSig = modSignals.enuSigSign.enuLong Then
                 oRow(nColIndex) = 1
                 nLongs = nLongs + 1
             End If
@@ -191,11 +191,11 @@ Friend Class ctlBlockConfirmationProbe
             End If
         Next iRec
 
-        If oSigSign = modSignals.enuSigSign.Short Then
+        If oSigSign = modSignals.enuSigSign.enuShort Then
             oRow(nColIndex) = -1
             nShorts = nShorts + 1
         End If
-        If oSigSign = modSignals.enuSigSign.Long Then
+        If oSigSign = modSignals.enuSigSign.enuLong Then
             oRow(nColIndex) = 1
             nLongs = nLongs + 1
         End If
@@ -217,7 +217,7 @@ Friend Class ctlBlockConfirmationProbe
         For iColumn = 0 To nColumns - 1
             dTemp = oDP.Date(nFirstRec + iColumn)
 
-            If nPeriodicity = enuPeriodicity.Minute Then
+            If nPeriodicity = enuPeriodicity.enuPeriodMinutes Then
                 moSystemsData.Columns.Add(TL(dTemp.ToString("t")), Type.GetType("System.Int32"))
             Else
                 moSystemsData.Columns.Add(TL(dTemp.ToString("d")), Type.GetType("System.Int32"))
@@ -271,26 +271,26 @@ Friend Class ctlBlockConfirmationProbe
         ' unchanged.
         If nConfirmMethod = CBlockConfirmation.enuConfirmationMethod.enuAll Then
             lblMinSignals.Text = "All of the sources must fire long (or short)."
-            If nVotedSignal = modSignals.enuSigSign.Long Then
+            If nVotedSignal = modSignals.enuSigSign.enuLong Then
                 ' With zero sources, 0 = 0 passes.
                 bFailed = nLongs <> nSources
             End If
-            If nVotedSignal = modSignals.enuSigSign.Short Then
+            If nVotedSignal = modSignals.enuSigSign.enuShort Then
                 bFailed = nShorts <> nSources
             End If
 
         ElseIf nConfirmMethod = CBlockConfirmation.enuConfirmationMethod.enuAny Then
             lblMinSignals.Text = "Any of the sources must fire long (or short)."
-            If nVotedSignal = modSignals.enuSigSign.Long Then
+            If nVotedSignal = modSignals.enuSigSign.enuLong Then
                 bFailed = nLongs = 0
             End If
-            If nVotedSignal = modSignals.enuSigSign.Short Then
+            If nVotedSignal = modSignals.enuSigSign.enuShort Then
                 bFailed = nShorts = 0
             End If
 
         ElseIf nConfirmMethod = CBlockConfirmation.enuConfirmationMethod.enuPercentage Then
             lblMinSignals.Text = CStr(Math.Round(fConfirmPct * 100, 2)) & "% of the sources must fire long (or short)."
-            If nVotedSignal = modSignals.enuSigSign.Long Then
+            If nVotedSignal = modSignals.enuSigSign.enuLong Then
                 ' Zero sources count as 100% so the check passes. fConfirmPct is a fraction.
                 ' Example: 3 longs of 4 sources is 0.75, which fails against 0.8.
                 If nSources = 0 Then
@@ -300,7 +300,7 @@ Friend Class ctlBlockConfirmationProbe
                 End If
                 lblMinSignals.Text = lblMinSignals.Text & CStr(Math.Round(fPercentLongs * 100, 2)) & "% of the sources are long."
             End If
-            If nVotedSignal = modSignals.enuSigSign.Short Then
+            If nVotedSignal = modSignals.enuSigSign.enuShort Then
                 If nSources = 0 Then
                     fPercentLongs = 1
                 Else
@@ -311,12 +311,12 @@ Friend Class ctlBlockConfirmationProbe
             bFailed = fPercentLongs < fConfirmPct
         End If
 
-        If nVotedSignal <> modSignals.enuSigSign.NoSignal Then
+        If nVotedSignal <> modSignals.enuSigSign.enuNone Then
             If bFailed Then
                 picMinSignals.Image = moXImage
-            ElseIf nVotedSignal = modSignals.enuSigSign.Long Then
+            ElseIf nVotedSignal = modSignals.enuSigSign.enuLong Then
                 picMinSignals.Image = moLongImage
-            ElseIf nVotedSignal = modSignals.enuSigSign.Short Then
+            ElseIf nVotedSignal = modSignals.enuSigSign.enuShort Then
                 picMinSignals.Image = moShortImage
             End If
         End If

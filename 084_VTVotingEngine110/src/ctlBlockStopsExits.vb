@@ -197,13 +197,13 @@ Public Class ctlBlockStopsExits
                     nIndex = mdvStops.Find(sStop)
                     Select Case True
                         Case optEntryHighLow.Checked
-                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuHighLowPrices
+                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
                         Case optEntryClose.Checked
-                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuClosePrices
+                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                         Case optEntryEntry.Checked
-                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuEntryPrices
+                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
                         Case optEntryOpen.Checked
-                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuOpenPrices
+                            nEntryCalcOpt = ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                     End Select
                     ' DisplayParameters also checks these buttons during redisplay, so the value
                     ' is written only when it differs. That keeps the row unchanged for
@@ -330,7 +330,7 @@ Public Class ctlBlockStopsExits
 
                     sStrategy = tdbStops.Columns("Stop").Text
 
-                    Call mdelAddParam(New String() {Nothing, Nothing, sStrategy, "Enabled"}, ZenveLor.enuFieldType.enuDataBoolean, True, -1, 0, 1)
+                    Call mdelAddParam(New String() {Nothing, Nothing, sStrategy, "Enabled"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, True, -1, 0, 1)
                 End If
             End If
 
@@ -424,7 +424,7 @@ Public Class ctlBlockStopsExits
 
                 aParams = New String() {Nothing, Nothing, sStop, sParamName, "Default"}
 
-                mdelAddParam.Invoke(aParams, ZenveLor.enuFieldType.enuDataSingle, False, 0, 0, 0)
+                mdelAddParam.Invoke(aParams, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -654,8 +654,8 @@ Public Class ctlBlockStopsExits
     Private Sub InitGrids()
         VelnoMex.CGrid.InitGrid(tdbStops)
         VelnoMex.CGrid.InitGrid(tdbParameters)
-        moGridStops = New VelnoMex.CGrid(tdbStops, VelnoMex.CGrid.enuMultiSelect.None, True)
-        moGridParameters = New VelnoMex.CGrid(tdbParameters, VelnoMex.CGrid.enuMultiSelect.None, False)
+        moGridStops = New VelnoMex.CGrid(tdbStops, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectNone, True)
+        moGridParameters = New VelnoMex.CGrid(tdbParameters, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectNone, False)
 
         'freeze the stop column
         tdbStops.Splits(0).DisplayColumns("Stop").Locked = True
@@ -734,13 +734,13 @@ Public Class ctlBlockStopsExits
             If tdbStops.Columns("ClosePrices").Value Then optClose.Checked = True Else optHighLow.Checked = True
 
             Select Case CInt(tdbStops.Columns("EntryCalcOption").Value)
-                Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLowPrices
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
                     optEntryHighLow.Checked = True
-                Case ZenveLor.INSStops.enuEntryCalcOptions.enuClosePrices
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuClose
                     optEntryClose.Checked = True
-                Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntryPrices
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuEntry
                     optEntryEntry.Checked = True
-                Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpenPrices
+                Case ZenveLor.INSStops.enuEntryCalcOptions.enuOpen
                     optEntryOpen.Checked = True
             End Select
 
@@ -792,7 +792,7 @@ Public Class ctlBlockStopsExits
         ' parameters are skipped and get no row.
         For i = 0 To oStop.NumParameters - 1
             '****** if the parameter is not an indicator or code block, add it to the grid ******
-            If (oStop.ParameterType(i) <> ZenveLor.enuParamType.enuCodeBlockParam) And (oStop.ParameterType(i) <> ZenveLor.enuParamType.enuUserParameter) Then
+            If (oStop.ParameterType(i) <> ZenveLor.enuParamType.enuParamTypeString) And (oStop.ParameterType(i) <> ZenveLor.enuParamType.enuParamTypePlot) Then
 
                 '****** add a new line to the parameter data table ******
                 oView = mdvParameters.AddNew

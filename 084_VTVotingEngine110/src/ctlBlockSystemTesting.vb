@@ -101,9 +101,9 @@ Friend Class ctlBlockSystemTesting
             ' Joining an enum with & gives its numeric value, so in picking mode each tooltip
             ' shows the number for that choice.
             If (Not mdelAddParam Is Nothing) Then
-                ToolTip1.SetToolTip(optEnterBoth, TL("Generate both long and short signals (" & enumAcceptableSignals.Both & ")."))
-                ToolTip1.SetToolTip(optEnterLongs, TL("Generate long signals only (" & enumAcceptableSignals.LongOnly & ")."))
-                ToolTip1.SetToolTip(optEnterShorts, TL("Generate short signals only (" & enumAcceptableSignals.ShortOnly & ")."))
+                ToolTip1.SetToolTip(optEnterBoth, TL("Generate both long and short signals (" & enumAcceptableSignals.enuBoth & ")."))
+                ToolTip1.SetToolTip(optEnterLongs, TL("Generate long signals only (" & enumAcceptableSignals.enuLongs & ")."))
+                ToolTip1.SetToolTip(optEnterShorts, TL("Generate short signals only (" & enumAcceptableSignals.enuShorts & ")."))
             Else
                 ToolTip1.SetToolTip(optEnterBoth, TL("Generate both long and short signals."))
                 ToolTip1.SetToolTip(optEnterLongs, TL("Generate long signals only."))
@@ -348,7 +348,7 @@ Friend Class ctlBlockSystemTesting
                 If (StrComp(e.Column.Name, "Enabled", vbTextCompare) = 0) Then
                     Dim sID As String
                     sID = tdbSystems.Columns("Name").Text
-                    mdelAddParam(New String() {Nothing, Nothing, sID, "Enabled"}, ZenveLor.enuFieldType.BoolType, True, -1, 0, 1)
+                    mdelAddParam(New String() {Nothing, Nothing, sID, "Enabled"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, True, -1, 0, 1)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcedureName)
@@ -392,7 +392,7 @@ Friend Class ctlBlockSystemTesting
             sParameter = tdbParameters.Columns("Parameter").CellValue(tdbParameters.Row)
             Dim sID() As String
             sID = New String() {Nothing, Nothing, sName, sParameter, "DefaultValue"}
-            mdelAddParam(sID, ZenveLor.enuFieldType.IntegerType, False, 0, 0, 0)
+            mdelAddParam(sID, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcedureName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcedureName, True)
         End Try
@@ -421,7 +421,7 @@ Friend Class ctlBlockSystemTesting
             Else
                 ' The direction is reported with Both and ShortOnly as bounds, and the radio
                 ' buttons are left as they were.
-                mdelAddParam(New String() {Nothing, Nothing, "SignalDirection"}, ZenveLor.enuFieldType.SignalDirectionType, True, 0, enumAcceptableSignals.Both, enumAcceptableSignals.ShortOnly)
+                mdelAddParam(New String() {Nothing, Nothing, "SignalDirection"}, ZenveLor.enuFieldType.enuFieldTypeLong, True, 0, enumAcceptableSignals.enuBoth, enumAcceptableSignals.enuShorts)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcedureName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcedureName, True)
@@ -481,9 +481,9 @@ Friend Class ctlBlockSystemTesting
         mbEnableAlignTimeframes = bEnableAlignTimeframes
 
         If (bEnableAlignTimeframes) Then
-            optAlignHigherTimeframes.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.AlignTimeframes)
-            optUsePreviousFullBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.UsePreviousFullBar)
-            optFormingBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.UseFormingBar)
+            optAlignHigherTimeframes.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign)
+            optUsePreviousFullBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUsePreviousBar)
+            optFormingBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar)
         Else
             ' Forming Bar is checked and then all three are cleared again below, so nothing ends
             ' up checked. GetValues then falls through to UseFormingBar. mbUISetProgrammatic is
@@ -522,11 +522,11 @@ Friend Class ctlBlockSystemTesting
         ' There is no Case Else, so any other value leaves all three unchecked, and GetValues then
         ' reports Both.
         Select Case nAcceptableSignals
-            Case enumAcceptableSignals.Both
+            Case enumAcceptableSignals.enuBoth
                 optEnterBoth.Checked = True
-            Case enumAcceptableSignals.LongOnly
+            Case enumAcceptableSignals.enuLongs
                 optEnterLongs.Checked = True
-            Case enumAcceptableSignals.ShortOnly
+            Case enumAcceptableSignals.enuShorts
                 optEnterShorts.Checked = True
         End Select
 
@@ -603,8 +603,8 @@ Friend Class ctlBlockSystemTesting
         oSettings.Dispose()
 
         ' The systems grid is multi-select and the parameters grid single-select.
-        moGridSystems = New CGrid(tdbSystems, CGrid.enuMultiSelect.Multiple, True)
-        moGridParameters = New CGrid(tdbParameters, CGrid.enuMultiSelect.Single, False)
+        moGridSystems = New CGrid(tdbSystems, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
+        moGridParameters = New CGrid(tdbParameters, CGrid.enuMultiSelect.enuMultiSelectNone, False)
 
         tdbSystems.Splits(0).DisplayColumns("Name").Locked = True
         tdbSystems.Splits(0).DisplayColumns("Description").Locked = True
@@ -645,11 +645,11 @@ Friend Class ctlBlockSystemTesting
         ' In an ST_DEBUG build nHigherTimeframesMethod is not assigned, so the caller's value
         ' comes back unchanged. When nothing is checked, the result is UseFormingBar.
         If (optAlignHigherTimeframes.Checked) Then
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.AlignTimeframes
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign
         ElseIf (optUsePreviousFullBar.Checked) Then
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.UsePreviousFullBar
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUsePreviousBar
         Else
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.UseFormingBar
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar
         End If
 #End If
         ctlOptimization.GetValues(oStopNBar, oStopNPP, bReversingSignals, nOptimizeBy)
@@ -657,13 +657,13 @@ Friend Class ctlBlockSystemTesting
         ' The first checked button wins. With none checked, the result is Both.
         Select Case (True)
             Case optEnterBoth.Checked
-                nAcceptableSignals = enumAcceptableSignals.Both
+                nAcceptableSignals = enumAcceptableSignals.enuBoth
             Case optEnterLongs.Checked
-                nAcceptableSignals = enumAcceptableSignals.LongOnly
+                nAcceptableSignals = enumAcceptableSignals.enuLongs
             Case optEnterShorts.Checked
-                nAcceptableSignals = enumAcceptableSignals.ShortOnly
+                nAcceptableSignals = enumAcceptableSignals.enuShorts
             Case Else
-                nAcceptableSignals = enumAcceptableSignals.Both
+                nAcceptableSignals = enumAcceptableSignals.enuBoth
         End Select
     End Sub
 
@@ -728,7 +728,7 @@ Friend Class ctlBlockSystemTesting
             ' Timeframe and choice-box parameters get no row. Parameter keeps the system's own
             ' index, so gaps can appear. For example, if parameter 1 is a timeframe, the rows are
             ' 0, 2, 3 and so on.
-            If (oSystemBase.ParameterType(nParameter) <> enuParamType.TimeframesType) And (oSystemBase.ParameterType(nParameter) <> enuParamType.ChoiceBoxType) Then
+            If (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypePeriod) And (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypeEnum) Then
                 nRow = mdvParameters.AddNew()
                 nRow("Name") = sName
                 nRow("Parameter") = nParameter

@@ -73,16 +73,16 @@ Friend Class ctlBlockSystemTestingProbe
                 ' Keeps signals on bars nRec - nLookBack through nRec inclusive. For example, nRec
                 ' 100 and nLookBack 5 keep bars 95 to 100, and nLookBack 0 keeps only bar nRec.
                 If oTrack.anRec(k) >= (nRec - nLookBack) And oTrack.anRec(k) <= nRec Then
-                    If SigSign(oTrack.anSig(k)) <> enuSigSign.nssNone Then
+                    If SigSign(oTrack.anSig(k)) <> enuSigSign.enuNone Then
                         Dim oGrid As DataRow = moSystemsData.NewRow
                         oGrid(0) = oTrack.sSystem
                         oGrid(1) = ""
-                        If SigSign(oTrack.anSig(k)) = enuSigSign.nssLong Then
+                        If SigSign(oTrack.anSig(k)) = enuSigSign.enuLong Then
                             ' The owner-draw handler matches this text to choose the long or short
                             ' icon.
                             oGrid(1) = "1"
                         End If
-                        If SigSign(oTrack.anSig(k)) = enuSigSign.nssShort Then
+                        If SigSign(oTrack.anSig(k)) = enuSigSign.enuShort Then
                             oGrid(1) = "-1"
                         End If
                         If nLookBack <> 0 Then

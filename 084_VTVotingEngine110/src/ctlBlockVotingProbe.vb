@@ -191,11 +191,11 @@ Friend Class ctlBlockVotingProbe
 					End If
 					
 					'sig mark
-					If SigSign(tVotingProbe.atData(nSource).anSig(nSignal)) = enuSigSign.nLong Then
+					If SigSign(tVotingProbe.atData(nSource).anSig(nSignal)) = enuSigSign.enuLong Then
 						'the grid knows how to draw this
 						oDr.Item(3) = "1"
 					End If
-					If SigSign(tVotingProbe.atData(nSource).anSig(nSignal)) = enuSigSign.nShort Then
+					If SigSign(tVotingProbe.atData(nSource).anSig(nSignal)) = enuSigSign.enuShort Then
 						'the grid knows how draw draw this
 						oDr.Item(3) = "-1"
 					End If
@@ -266,11 +266,11 @@ Friend Class ctlBlockVotingProbe
 		End If
 		
 		'set up the image showing signal direction
-		If tVotingProbe.nVoteMethodSig = enuSigSign.nLong Then
+		If tVotingProbe.nVoteMethodSig = enuSigSign.enuLong Then
 			picVotingMethod.Image = moLongImage
-		ElseIf tVotingProbe.nVoteMethodSig = enuSigSign.nShort Then
+		ElseIf tVotingProbe.nVoteMethodSig = enuSigSign.enuShort Then
 			picVotingMethod.Image = moShortImage
-		ElseIf tVotingProbe.nVoteMethodSig = enuSigSign.nNone And _
+		ElseIf tVotingProbe.nVoteMethodSig = enuSigSign.enuNone And _
 			   (tVotingProbe.nLongs <> 0 Or tVotingProbe.nShorts <> 0) Then
 			' The X appears only when signals existed but the vote gave no direction. With no
 			' signals at all, the image is left as it was.
@@ -294,13 +294,13 @@ Friend Class ctlBlockVotingProbe
 		ElseIf nConflictRes = CBlockVoting.enuConflictResolution.enuNoSignal Then
 			lblConflictResolution.Text = TL("Do not generate a signal")
 		ElseIf nConflictRes = CBlockVoting.enuConflictResolution.enuPercent Then
-			If tVotingProbe.nConflictResSig = enuSigSign.nLong Then
+			If tVotingProbe.nConflictResSig = enuSigSign.enuLong Then
 				' This share is taken over signals, not sources. For example, 6 longs and 2 shorts
 				' give 75% Long.
 				fPct = tVotingProbe.nLongs / (tVotingProbe.nLongs + tVotingProbe.nShorts)
 				sDominantSig = "Long"
 			End If
-			If tVotingProbe.nConflictResSig = enuSigSign.nShort Then
+			If tVotingProbe.nConflictResSig = enuSigSign.enuShort Then
 				fPct = tVotingProbe.nShorts / (tVotingProbe.nLongs + tVotingProbe.nShorts)
 				sDominantSig = "Short"
 			End If
@@ -313,12 +313,12 @@ Friend Class ctlBlockVotingProbe
 		End If
 		
 		'set up the image showing signal direction
-		If tVotingProbe.nConflictResSig = enuSigSign.nLong Then
+		If tVotingProbe.nConflictResSig = enuSigSign.enuLong Then
 			picConflictResolution.Image = moLongImage
-		ElseIf tVotingProbe.nConflictResSig = enuSigSign.nShort Then
+		ElseIf tVotingProbe.nConflictResSig = enuSigSign.enuShort Then
 			picConflictResolution.Image = moShortImage
-		ElseIf tVotingProbe.nConflictResSig = enuSigSign.nNone And _
-			   tVotingProbe.nVoteMethodSig <> enuSigSign.nNone Then
+		ElseIf tVotingProbe.nConflictResSig = enuSigSign.enuNone And _
+			   tVotingProbe.nVoteMethodSig <> enuSigSign.enuNone Then
 			' The X marks a direction from the voting method that conflict resolution suppressed.
 			' When neither produced a direction, the image is left as it was.
 			picConflictResolution.Image = moXImage

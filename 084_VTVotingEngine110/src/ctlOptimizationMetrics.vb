@@ -72,9 +72,9 @@ Friend Class ctlOptimizationMetrics
         Select Case oStopNPP.Term
             ' A term outside these three leaves every option unchecked. GetStopsInformation then
             ' leaves the stop's Term as it was.
-            Case enuTerm.nShort : optTermShort.Checked = True
-            Case enuTerm.nMedium : optTermMedium.Checked = True
-            Case enuTerm.nLong : optTermLong.Checked = True
+            Case enuTerm.enuTermShort : optTermShort.Checked = True
+            Case enuTerm.enuTermMedium : optTermMedium.Checked = True
+            Case enuTerm.enuTermLong : optTermLong.Checked = True
         End Select
 
         'Set reversing signals
@@ -180,16 +180,16 @@ Friend Class ctlOptimizationMetrics
     Public Shared Sub SetOptimizeByComboBox(ByVal cmbBox As ComboBox, ByVal nSelect As enuCalculationType)
         cmbBox.Items.Clear()
         ' The insert order must match the indices in the Select Case below.
-        cmbBox.Items.Insert(0, New TypeOptimizeBy(enuCalculationType.nProfitPercent, TL("Hit Rate")))
-        cmbBox.Items.Insert(1, New TypeOptimizeBy(enuCalculationType.nAnnualizedPercent, TL("APR")))
-        cmbBox.Items.Insert(2, New TypeOptimizeBy(enuCalculationType.nTotalNetProfit, TL("Net Profit")))
-        cmbBox.Items.Insert(3, New TypeOptimizeBy(enuCalculationType.nAvgNetProfit, TL("Profit per Trade")))
+        cmbBox.Items.Insert(0, New TypeOptimizeBy(enuCalculationType.enuCalculationTypeHitRate, TL("Hit Rate")))
+        cmbBox.Items.Insert(1, New TypeOptimizeBy(enuCalculationType.enuCalculationTypeAPR, TL("APR")))
+        cmbBox.Items.Insert(2, New TypeOptimizeBy(enuCalculationType.enuCalculationTypeNetProfit, TL("Net Profit")))
+        cmbBox.Items.Insert(3, New TypeOptimizeBy(enuCalculationType.enuCalculationTypeAvgPerTrade, TL("Profit per Trade")))
 
         Select Case nSelect
-            Case enuCalculationType.nProfitPercent : cmbBox.SelectedIndex = 0
-            Case enuCalculationType.nAnnualizedPercent : cmbBox.SelectedIndex = 1
-            Case enuCalculationType.nTotalNetProfit : cmbBox.SelectedIndex = 2
-            Case enuCalculationType.nAvgNetProfit : cmbBox.SelectedIndex = 3
+            Case enuCalculationType.enuCalculationTypeHitRate : cmbBox.SelectedIndex = 0
+            Case enuCalculationType.enuCalculationTypeAPR : cmbBox.SelectedIndex = 1
+            Case enuCalculationType.enuCalculationTypeNetProfit : cmbBox.SelectedIndex = 2
+            Case enuCalculationType.enuCalculationTypeAvgPerTrade : cmbBox.SelectedIndex = 3
             Case Else
                 ' An unknown stored value, such as a bad INI number, falls back to APR.
                 cmbBox.SelectedIndex = 1
@@ -218,7 +218,7 @@ Friend Class ctlOptimizationMetrics
         Next
         If oStop.TermUsed = True Then
             ' A missing Term entry defaults to medium.
-            oStop.Term = CType(oIni.LoadData(oStop.Name, "Term", CInt(enuTerm.nMedium)), enuTerm)
+            oStop.Term = CType(oIni.LoadData(oStop.Name, "Term", CInt(enuTerm.enuTermMedium)), enuTerm)
         End If
     End Sub
 
@@ -251,9 +251,9 @@ Friend Class ctlOptimizationMetrics
         ' The first checked option wins. With none checked, Term keeps its current value.
         Select Case True
 
-            Case optTermShort.Checked = True : oStopNPP.Term = enuTerm.nShort
-            Case optTermMedium.Checked = True : oStopNPP.Term = enuTerm.nMedium
-            Case optTermLong.Checked = True : oStopNPP.Term = enuTerm.nLong
+            Case optTermShort.Checked = True : oStopNPP.Term = enuTerm.enuTermShort
+            Case optTermMedium.Checked = True : oStopNPP.Term = enuTerm.enuTermMedium
+            Case optTermLong.Checked = True : oStopNPP.Term = enuTerm.enuTermLong
 
         End Select
 
@@ -305,7 +305,7 @@ Friend Class ctlOptimizationMetrics
                 Exit Sub
             End If
 
-            Call Me.mdelAddParam(New String() {Nothing, Nothing, "Performance"}, enuFieldType.nBool, True, 0, 1, 1)
+            Call Me.mdelAddParam(New String() {Nothing, Nothing, "Performance"}, enuFieldType.enuFieldTypeBoolean, True, 0, 1, 1)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
@@ -322,7 +322,7 @@ Friend Class ctlOptimizationMetrics
                 Exit Sub
             End If
 
-            Call Me.mdelAddParam(New String() {Nothing, Nothing, "OptimizeBy"}, enuFieldType.nBool, True, 0, 4, 1)
+            Call Me.mdelAddParam(New String() {Nothing, Nothing, "OptimizeBy"}, enuFieldType.enuFieldTypeBoolean, True, 0, 4, 1)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
@@ -346,7 +346,7 @@ Friend Class ctlOptimizationMetrics
                 Exit Sub
             End If
 
-            Call Me.mdelAddParam(New String() {Nothing, Nothing, "Term"}, enuFieldType.nBool, True, 0, 2, 1)
+            Call Me.mdelAddParam(New String() {Nothing, Nothing, "Term"}, enuFieldType.enuFieldTypeBoolean, True, 0, 2, 1)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
@@ -367,7 +367,7 @@ Friend Class ctlOptimizationMetrics
                 Exit Sub
             End If
 
-            Call Me.mdelAddParam(New String() {Nothing, Nothing, "ReversingSignal"}, enuFieldType.nYesNo, False, -1, 0, 1)
+            Call Me.mdelAddParam(New String() {Nothing, Nothing, "ReversingSignal"}, enuFieldType.enuFieldTypeBoolean, False, -1, 0, 1)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
@@ -383,7 +383,7 @@ Friend Class ctlOptimizationMetrics
                 Exit Sub
             End If
 
-            Call Me.mdelAddParam(New String() {Nothing, Nothing, "NumBars"}, enuFieldType.nBool, False, -1, 5, 1)
+            Call Me.mdelAddParam(New String() {Nothing, Nothing, "NumBars"}, enuFieldType.enuFieldTypeBoolean, False, -1, 5, 1)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)

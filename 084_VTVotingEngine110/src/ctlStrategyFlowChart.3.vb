@@ -179,9 +179,9 @@ Partial Public Class ctlStrategyFlowChart
 
 
                 ' Compile all files to ensure everything is good.
-                If VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.vbpStrategyScript, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath), False, False, True, True, oBlock.SettingsDate, sCompileErrors) = True Then
+                If VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileStrategies, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath), False, False, True, True, oBlock.SettingsDate, sCompileErrors) = True Then
                     oFailedVBAFiles = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sCompileErrors)
-                    VTVBA110.CIDE.DeleteFailedScripts(oFailedVBAFiles, enumVBAScriptType.ProgramPath_Strategy, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath))
+                    VTVBA110.CIDE.DeleteFailedScripts(oFailedVBAFiles, enumVBAScriptType.enuInvalid, System.IO.Path.GetFileNameWithoutExtension(msStrategyPath))
                 End If
 
                 ' This flag uses the same test that turns a block's border red in

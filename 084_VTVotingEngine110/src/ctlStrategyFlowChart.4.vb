@@ -386,7 +386,7 @@ Partial Public Class ctlStrategyFlowChart
           arrows(2).X = (.Left + .Width + nOffset) + nSize
 
           'Draw green arrows if they exist
-          If .FirstSignal = enuSignals.UpBuy Or .SecondSignal = enuSignals.UpUp Then
+          If .FirstSignal = enuSignals.enuSignalsLong Or .SecondSignal = enuSignals.enuSignalsLong Then
               arrows(0).Y = (.Top + .Height \ 2) - nOffset
               arrows(1).Y = ((.Top + .Height \ 2) - nOffset) - nSize
               arrows(2).Y = (.Top + .Height \ 2) - nOffset
@@ -396,7 +396,7 @@ Partial Public Class ctlStrategyFlowChart
           End If
 
           'Draw red arrows if they do exist
-          If .FirstSignal = enuSignals.DownSell Or .SecondSignal = enuSignals.DownDown Then
+          If .FirstSignal = enuSignals.enuSignalsShort Or .SecondSignal = enuSignals.enuSignalsShort Then
               arrows(0).Y = (.Top + .Height \ 2) + nOffset
               arrows(1).Y = ((.Top + .Height \ 2) + nOffset) + nSize
               arrows(2).Y = (.Top + .Height \ 2) + nOffset

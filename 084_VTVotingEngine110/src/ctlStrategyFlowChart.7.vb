@@ -24,8 +24,6 @@ Partial Public Class ctlStrategyFlowChart
     ''' ZOutFactor is the exact inverse of ZInFactor, so one step out undoes one step in, apart from
     ''' integer rounding.
     ''' </summary>
-    Private Const ZOutFactor As Single = 1 / 1.1
-    Private Const ZInFactor As Single = 1.1
 
     Public Sub ResetFlowChart()
         Dim sNativeInfo As String = String.Empty

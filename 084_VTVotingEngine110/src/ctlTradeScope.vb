@@ -189,7 +189,7 @@ Friend Class ctlTradeScope
             If String.Compare(msTemplate, "None", True) = 0 Then
                 Dim tBinSettings As TypeBinSettings
                 With tBinSettings
-                    .nBinningMethod = modAITypes.enuBinningMethod.enuFixedSamples 'Fill up an equal number of bins
+                    .nBinningMethod = modAITypes.enuBinningMethod.enuEqualSamples 'Fill up an equal number of bins
                     .nNumBinsSamples = 5
                     .fMinBin = 0
                     .fMaxBin = 100
@@ -197,7 +197,7 @@ Friend Class ctlTradeScope
                     .sCustomBoundaries = "20, 50, 80"
                 End With
                 'Initialize with blank settings
-                Initialize(msProject, msVBABaseName, msTemplate, New Collection, 5, IIf(mbStrategy, CTradeScope.enuScopeAnchor.enuCurrentPrice, CTradeScope.enuScopeAnchor.enuPreviousClose), enuPriceUnit.ATRUnit, 5, tBinSettings, mbStrategy, msStrategyPath, Nothing)
+                Initialize(msProject, msVBABaseName, msTemplate, New Collection, 5, IIf(mbStrategy, CTradeScope.enuScopeAnchor.enuCurrentPrice, CTradeScope.enuScopeAnchor.enuPreviousClose), enuPriceUnit.enuPriceUnitATR, 5, tBinSettings, mbStrategy, msStrategyPath, Nothing)
             Else
                 'Fill the values from the related template
                 Dim os As New CTradeScope(sTemplate, "", False)

@@ -61,11 +61,11 @@ Friend Class frmBinSettings
     ''' </summary>
     Public Sub Initialize(ByVal tBinSettings As TypeBinSettings, ByVal bOutput As Boolean)
         Select Case tBinSettings.nBinningMethod
-            Case enuBinningMethod.BINNING_METHOD_EQUAL_SAMPLES
+            Case modAITypes.enuBinningMethod.enuEqualSamples
                 optEqualSamples.Checked = True
-            Case enuBinningMethod.BINNING_METHOD_EQUAL_SIZE
+            Case modAITypes.enuBinningMethod.enuEqualSize
                 optEqualSize.Checked = True
-            Case enuBinningMethod.BINNING_METHOD_CUSTOM_BOUNDARIES
+            Case modAITypes.enuBinningMethod.enuCustomBoundaries
                 optCustomBoundaries.Checked = True
         End Select
         txtNumBinsSamples.Text = tBinSettings.nNumBinsSamples.ToString
@@ -90,11 +90,11 @@ Friend Class frmBinSettings
         ' came in with.
         Select Case True
             Case optEqualSamples.Checked
-                tBinSettings.nBinningMethod = enuBinningMethod.BINNING_METHOD_EQUAL_SAMPLES
+                tBinSettings.nBinningMethod = modAITypes.enuBinningMethod.enuEqualSamples
             Case optEqualSize.Checked
-                tBinSettings.nBinningMethod = enuBinningMethod.BINNING_METHOD_EQUAL_SIZE
+                tBinSettings.nBinningMethod = modAITypes.enuBinningMethod.enuEqualSize
             Case optCustomBoundaries.Checked
-                tBinSettings.nBinningMethod = enuBinningMethod.BINNING_METHOD_CUSTOM_BOUNDARIES
+                tBinSettings.nBinningMethod = modAITypes.enuBinningMethod.enuCustomBoundaries
         End Select
 
         tBinSettings.nNumBinsSamples = CInt(txtNumBinsSamples.Text)

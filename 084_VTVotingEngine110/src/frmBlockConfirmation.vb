@@ -1,7 +1,6 @@
 Imports ZenveLor.modLocalize
 Imports ZenveLor.modOTError
 Imports VTGraphs110.modColor
-Imports VTReportingEngine110.modMain
 Imports VelnoMex.modLockYES
 
 ''' <summary>

@@ -194,7 +194,7 @@ Friend Class frmBlockConsensus
             oForm.Initialize(msPath, msUniqueID, mcolInputs, moStopNBar, moStopNPP, mnTargetType, mbRetrain, moLongMatrix, moShortMatrix, msVBABaseName, mfParameter, msVBATargetLong, msVBATargetShort, mbResearch, mbCollect, mdelAddParam)
             If oForm.ShowDialog() = DialogResult.OK Then
                 oForm.GetValues(mcolInputs, moStopNBar, moStopNPP, mnTargetType, mbRetrain, moLongMatrix, moShortMatrix, mfParameter, msVBATargetLong, msVBATargetShort, mbCollect)
-                ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.MatrixInputs, False, False, True, False, Nothing)
+                ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.enuFuzzyLogic, False, False, True, False, Nothing)
                 ' Symbols are reloaded only when there are inputs. DisplayInfo and the rest still
                 ' run either way.
                 If mcolInputs.Count > 0 Then InitSymbols(msSymbol)
@@ -239,7 +239,7 @@ Friend Class frmBlockConsensus
             oForm.GetValues(mcolInputs, moLongMatrix, moShortMatrix)
             oForm.Dispose()
 
-            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.MatrixInputs, False, False, True, False, Nothing)
+            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.enuFuzzyLogic, False, False, True, False, Nothing)
 
             DisplayInfo()
             DisplayCurves()
@@ -272,7 +272,7 @@ Friend Class frmBlockConsensus
             ' Only the last element of the path is filled. Elements 0 and 1 stay Nothing.
             oPath(2) = "Long Cutoff"
 
-            mdelAddParam.Invoke(oPath, enuFieldType.TextBox, False, 0, 0, 0)
+            mdelAddParam.Invoke(oPath, enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -285,7 +285,7 @@ Friend Class frmBlockConsensus
             Dim oPath(2) As String
             oPath(2) = "Short Cutoff"
 
-            mdelAddParam.Invoke(oPath, enuFieldType.TextBox, False, 0, 0, 0)
+            mdelAddParam.Invoke(oPath, enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -298,7 +298,7 @@ Friend Class frmBlockConsensus
             Dim oPath(2) As String
             oPath(2) = "Ingore Samples"
 
-            mdelAddParam.Invoke(oPath, enuFieldType.ComboBox, False, 0, 0, 0)
+            mdelAddParam.Invoke(oPath, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -311,7 +311,7 @@ Friend Class frmBlockConsensus
             Dim oPath(2) As String
             oPath(2) = "Cluster Method"
 
-            mdelAddParam.Invoke(oPath, enuFieldType.ComboBox, False, 0, 0, 0)
+            mdelAddParam.Invoke(oPath, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -324,7 +324,7 @@ Friend Class frmBlockConsensus
             Dim oPath(2) As String
             oPath(2) = "Filter Type"
 
-            mdelAddParam.Invoke(oPath, enuFieldType.ComboBox, False, 0, 0, 0)
+            mdelAddParam.Invoke(oPath, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
         Catch ex As Exception
             LogError(ex)
         End Try
@@ -398,7 +398,7 @@ Friend Class frmBlockConsensus
             lstFilterType.Cursor = Cursors.Hand
         End If
 
-        ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Variable", True, modAITypes.enuAIType.MatrixInputs, False, False, True, False, Nothing)
+        ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Variable", True, modAITypes.enuAIType.enuFuzzyLogic, False, False, True, False, Nothing)
 
         txtLongCutoff.Text = fLongCutoff.ToString
         txtShortCutoff.Text = fShortCutoff.ToString

@@ -108,7 +108,7 @@ Friend Class frmBlockConsensusAnalysis
         End If
 
 
-        ctlAIEditor1.Initialize(colVariables, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, VelnoMex.modAITypes.enuAIType.Consensus, False, True, mbShowLong, False, Nothing)
+        ctlAIEditor1.Initialize(colVariables, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, VelnoMex.modAITypes.enuAIType.enuFuzzyLogic, False, True, mbShowLong, False, Nothing)
         ctlAIEditor1.EnableCopyPaste = False
 
         InitPlotList()
@@ -162,7 +162,7 @@ Friend Class frmBlockConsensusAnalysis
             ' and 2 map to inputs 1 and 3, and input 2 keeps a range of 0 to 0.
             nCol = 1
             For nSignal = 1 To mafLongMinScore.Length - 1
-                If Not matVariables(nSignal).nSignal = VelnoMex.modAITypes.enuAISignalType.Short Then
+                If Not matVariables(nSignal).nSignal = VelnoMex.modAITypes.enuAISignalType.enuShort Then
                     moLongMatrix.GetMatrixRange(nCol, mafLongMinScore(nSignal), mafLongMaxScore(nSignal))
                     nCol += 1
                 End If
@@ -182,7 +182,7 @@ Friend Class frmBlockConsensusAnalysis
             ' Same mapping as the long side, but Long-only inputs are skipped here.
             nCol = 1
             For nSignal = 1 To mafShortMinScore.Length - 1
-                If Not matVariables(nSignal).nSignal = VelnoMex.modAITypes.enuAISignalType.Long Then
+                If Not matVariables(nSignal).nSignal = VelnoMex.modAITypes.enuAISignalType.enuLong Then
                     moShortMatrix.GetMatrixRange(nCol, mafShortMinScore(nSignal), mafShortMaxScore(nSignal))
                     nCol += 1
                 End If

@@ -77,9 +77,9 @@ Partial Friend Class frmBlockConsensusProbe
 		Dim tStream As System.IO.Stream
 		' Any signal other than long or short shows the X icon.
 		Select Case nSignal
-			Case ZenveLor.enuSignals.LongSig
+			Case ZenveLor.enuSignals.enuSignalsLong
 				tStream = oResource.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
-			Case ZenveLor.enuSignals.ShortSig
+			Case ZenveLor.enuSignals.enuSignalsShort
 				tStream = oResource.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
 			Case Else
 				tStream = oResource.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
@@ -184,7 +184,7 @@ Partial Friend Class frmBlockConsensusProbe
 			oInput = mcolInputs.Item(nInputIndex + 1)
 			
 			'skip inputs that belong to the opposite signal direction
-			If (moProbe.LongSig And oInput.nSignal <> enuAISignalType.ShortSignal) Or (Not moProbe.LongSig And oInput.nSignal <> enuAISignalType.LongSignal) Then
+			If (moProbe.LongSig And oInput.nSignal <> modAITypes.enuAISignalType.enuShort) Or (Not moProbe.LongSig And oInput.nSignal <> modAITypes.enuAISignalType.enuLong) Then
 				
 				'how we display this information depends on
 				'the type of information it is...in this case
@@ -257,7 +257,7 @@ Partial Friend Class frmBlockConsensusProbe
 				
 				' For other measurement types there is no bin, so the bin, low and high columns
 				' repeat the result text.
-				If Not (oInput.nType = enuAIMeasurementType.CategoryMeasurement) And Not (oInput.nType = enuAIMeasurementType.PredefinedMeasurement) Then
+				If Not (oInput.nType = modAITypes.enuAIMeasurementType.enuTrinary) And Not (oInput.nType = modAITypes.enuAIMeasurementType.enuContinuous) Then
 					oInputRow.Item("Bin Value") = sResult
 					oInputRow.Item("Low Value") = sResult
 					oInputRow.Item("High Value") = sResult
@@ -281,19 +281,19 @@ Partial Friend Class frmBlockConsensusProbe
 	
 	Private Sub SetupTarget(ByVal nTargetType As VTConsensusMatrixSolver110.CMatrix.enuTargetType, ByVal oStopNBar As ZenveLor.CStopBase, ByVal oStopNPP As ZenveLor.CStopBase)
 		Select Case nTargetType
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.PPT
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuProfit
 				lblCalculation.Text = TL("Calculation: Profit per Trade")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.APR
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuAPR
 				lblCalculation.Text = TL("Calculation: APR")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.Direction
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuDirection
 				lblCalculation.Text = TL("Calculation: Direction")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.SNR
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuSignalToNoise
 				lblCalculation.Text = TL("Calculation: Signal To Noise Ratio")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.Excursion
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuExcursion
 				lblCalculation.Text = TL("Calculation: Excursion")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.Wilders
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuWildersRisk
 				lblCalculation.Text = TL("Calculation: Wilders Risk")
-			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.Omni
+			Case VTConsensusMatrixSolver110.CMatrix.enuTargetType.enuOmniLanguageFormula
 				lblCalculation.Text = TL("Calculation: OmniLanguage Formula")
 		End Select
 		
@@ -305,11 +305,11 @@ Partial Friend Class frmBlockConsensusProbe
 		ElseIf oStopNPP.Enabled Then
 			lblTarget.Text = TL("Target: Next Pivot Point")
 			Select Case oStopNPP.Term
-				Case ZenveLor.enuTerm.ShortTerm
+				Case ZenveLor.enuTerm.enuTermShort
 					lblTargetInfo.Text = "Term: Short"
-				Case ZenveLor.enuTerm.MediumTerm
+				Case ZenveLor.enuTerm.enuTermMedium
 					lblTargetInfo.Text = "Term: Medium"
-				Case ZenveLor.enuTerm.LongTerm
+				Case ZenveLor.enuTerm.enuTermLong
 					lblTargetInfo.Text = "Term: Long"
 			End Select
 		Else

@@ -687,7 +687,7 @@ Partial Friend Class frmBlockFilter
                 sFilterName = tdbFilters.Columns("Filter").Text
 
                 If StrComp(e.Column.Name, "Enabled", vbTextCompare) = 0 Then
-                    mdelAddParam(New String() {Nothing, Nothing, sFilterName, "Enabled"}, ZenveLor.enuFieldType.m_Checkbox, True, -1, 0, 1)
+                    mdelAddParam(New String() {Nothing, Nothing, sFilterName, "Enabled"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, True, -1, 0, 1)
                 End If
 
             End If
@@ -753,7 +753,7 @@ Partial Friend Class frmBlockFilter
             sFilterName = CStr(tdbFilters.Columns("Name").CellValue(nRow))
             sParameterName = CStr(tdbParameters.Columns("Parameter").CellValue(tdbParameters.Row))
 
-            mdelAddParam(New String() {Nothing, Nothing, sFilterName, sParameterName, "Default"}, ZenveLor.enuFieldType.m_Text, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, sFilterName, sParameterName, "Default"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
             Exit Sub
         Catch ex As System.Exception When ZenveLor.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetailedC)
@@ -799,9 +799,9 @@ Partial Friend Class frmBlockFilter
             Case CBlockFilter.enuFilterMethod.enuPercent : Me.optPercent.Checked = True
         End Select
 
-        optAlignHigherTimeframes.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.Align)
-        optUsePreviousFullBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.UsePreviousBar)
-        optFormingBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.FormingBar)
+        optAlignHigherTimeframes.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign)
+        optUsePreviousFullBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUsePreviousBar)
+        optFormingBar.Checked = (nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar)
         fraHigherTimeframes.Visible = True
 
         Me.InitGrids()
@@ -873,8 +873,8 @@ Partial Friend Class frmBlockFilter
         VelnoMex.CGrid.LoadGrid(oIni, tdbParameters, anConditionWidth)
 
         ' initialize grid manager
-        Me.moGridFilters = New VelnoMex.CGrid(Me.tdbFilters, VelnoMex.CGrid.enuMultiSelect.Rows, True)
-        Me.moGridParameters = New VelnoMex.CGrid(Me.tdbParameters, VelnoMex.CGrid.enuMultiSelect.ExtendedSelect, False)
+        Me.moGridFilters = New VelnoMex.CGrid(Me.tdbFilters, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
+        Me.moGridParameters = New VelnoMex.CGrid(Me.tdbParameters, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectExtended, False)
 
         ' lock and hide fields
         Me.tdbFilters.Splits(0).DisplayColumns("Name").Locked = True
@@ -927,11 +927,11 @@ Partial Friend Class frmBlockFilter
         End Select
 
         If optAlignHigherTimeframes.Checked Then
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.Align
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuAlign
         ElseIf optUsePreviousFullBar.Checked Then
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.UsePreviousBar
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUsePreviousBar
         Else
-            nHigherTimeframesMethod = enuHigherTimeframesMethod.FormingBar
+            nHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar
         End If
 
         ' This reverses Initialize: "75" gives 0.75. It assumes ValidateInput has already accepted
@@ -1003,7 +1003,7 @@ Partial Friend Class frmBlockFilter
         If mbReCompile Then
             ' Only edits that set mbReCompile trigger a compile; the scripts are saved on every
             ' OK. A non-empty error list means at least one file failed.
-            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.FilterCode, sProjName, False, False, False, True, Date.MinValue, sQueriedErrorList)
+            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.enuCompileStrategies, sProjName, False, False, False, True, Date.MinValue, sQueriedErrorList)
 
             If Not (sQueriedErrorList Is Nothing OrElse sQueriedErrorList.Trim.Length = 0) Then    'It has some errors
                 vFilesHavingErrors = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sQueriedErrorList)
@@ -1016,7 +1016,7 @@ Partial Friend Class frmBlockFilter
                 ' reports Compiled as True.
                 If MsgBox(ZenveLor.modLocalize.TL("The following files have compiling errors: %1 Do you still want to save them?", vbNewLine & sErrMsg & vbNewLine), MsgBoxStyle.YesNo, ZenveLor.modLocalize.TL("Compile errors")) = MsgBoxResult.No Then
                     'Delete failed files
-                    VTVBA110.CIDE.DeleteFailedScripts(vFilesHavingErrors, ZenveLor.enumVBAScriptType.Filter, sProjName)
+                    VTVBA110.CIDE.DeleteFailedScripts(vFilesHavingErrors, ZenveLor.enumVBAScriptType.enuFilter, sProjName)
                     CBlockFilter.CleanPartCollection(vFilesHavingErrors, msNameRoot)
                     Return False
                 End If
@@ -1337,7 +1337,7 @@ Partial Friend Class frmBlockFilter
         ' A script beginning with an apostrophe is a VB comment line and is not saved as a
         ' condition script.
         If Not sScript.StartsWith("'") Then
-            CBlockFilter.SaveScript(sScriptName, sScript, sParamString, enumVBAScriptType.FilterCondition, System.IO.Path.GetFileNameWithoutExtension(msPath), True, bLong)
+            CBlockFilter.SaveScript(sScriptName, sScript, sParamString, enumVBAScriptType.enuFilter, System.IO.Path.GetFileNameWithoutExtension(msPath), True, bLong)
         End If
     End Sub
 

@@ -165,32 +165,32 @@ Friend Class frmBlockFilterProbe
         imgCancel = System.Drawing.Image.FromStream(oStream)
 
         oResultsTrack = New CVotingSignals.TypeTrack(oSignals, oPeriod, anTraces, anTraces)
-        nResultsSignal = oResultsTrack.Item(nRec)
+        nResultsSignal = oResultsTrack.Signal(nRec)
 
         'the child signal is the incomming signal...icon signifies whether
         'the signal combining (or blocking in this case) was successfu or
         'not
 
-        If nResultsSignal = enuSigSign.Long Then
+        If nResultsSignal = enuSigSign.enuLong Then
             picResultSig.Image = imgLong
-        ElseIf nResultsSignal = enuSigSign.Short Then
+        ElseIf nResultsSignal = enuSigSign.enuShort Then
             picResultSig.Image = imgShort
         End If
 
         ' With no child signal the incoming icon stays blank and the X icon is never shown.
         If oSignals.NumChildSignals > 0 Then
             oSrcTrack = New CVotingSignals.TypeTrack(oSignals.ChildSignals(0), oPeriod, anTraces, anTraces)
-            nMySignal = oSrcTrack.Item(nRec)
+            nMySignal = oSrcTrack.Signal(nRec)
 
-            If nMySignal = enuSigSign.Long Then
+            If nMySignal = enuSigSign.enuLong Then
                 picIncommingSig.Image = imgLong
-            ElseIf nMySignal = enuSigSign.Short Then
+            ElseIf nMySignal = enuSigSign.enuShort Then
                 picIncommingSig.Image = imgShort
             End If
 
             ' If the incoming bar had a signal and the result has none, the filters blocked it.
             ' The X icon then replaces the empty result icon.
-            If nMySignal <> enuSigSign.NoSignal And nResultsSignal = enuSigSign.NoSignal Then
+            If nMySignal <> enuSigSign.enuNone And nResultsSignal = enuSigSign.enuNone Then
                 picResultSig.Image = imgCancel
             End If
         End If

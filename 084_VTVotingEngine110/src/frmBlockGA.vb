@@ -160,7 +160,7 @@ Partial Friend Class frmBlockGA
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                .GetValues(mcolGenes, mcolDataFilters, moStopNBar, moStopNPP, moGA, msVBATargetLong, msVBATargetShort)
 
-               ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.GAType, False, False, True, False, Nothing)
+               ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, False, True, False, Nothing)
                ' InitDates must run before DisplayRuleInfo, because it may change mdDate.
                If mcolGenes.Count > 0 Then
                   InitDates(mdDate)
@@ -195,8 +195,8 @@ Partial Friend Class frmBlockGA
          ctlGAAccuracy.GetValues(mnCannedSetting, matCannedSettings)
 
          ' Redundancy is allowed only for the APR, hit rate and profit-per-trade fitness types.
-         bAllowRedundancy = (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftAPR) Or
-                           (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftHitRate) Or (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftProfitPerTrade)
+         bAllowRedundancy = (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eAPR) Or
+                           (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eHitRate) Or (moGA.FitnessType = VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eProfitPerTrade)
 
          Dim fmKB As New frmBlockGAKBEditor(moGA, mcolGenes, msPath, msUniqueID, bHasKB, msVBABaseName, moGA.Discretization, moGA.ConstraintMinNumActiveGenes, mnCannedSetting, matCannedSettings, bAllowRedundancy)
 
@@ -206,7 +206,7 @@ Partial Friend Class frmBlockGA
          ' re-initialised with the returned canned settings before it redisplays.
          fmKB.GetValues(mcolGenes, mnCannedSetting, matCannedSettings)
 
-         ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.GAType, False, False, True, False, Nothing)
+         ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, False, True, False, Nothing)
          ctlGAAccuracy.Initialize(mnCannedSetting, matCannedSettings, True, moGA, mcolGenes)
          ctlGAAccuracy.DisplayRuleInfo(mdDate)
          DisplayGAInfo()
@@ -336,7 +336,7 @@ Partial Friend Class frmBlockGA
 
          ' The editor and accuracy control get colGenes before mcolGenes is set. They do not
          ' depend on the field.
-         ctlAIEditor1.Initialize(colGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.GAType, False, False, True, False, Nothing)
+         ctlAIEditor1.Initialize(colGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, False, True, False, Nothing)
 
 		ctlGAAccuracy.Initialize(nCannedSetting, atCannedSettings, True, oGA, colGenes)
 
@@ -517,14 +517,14 @@ Partial Friend Class frmBlockGA
       ' 2, 5.".
       For nIndex = 0 To mcolGenes.Count - 1
          tInput = mcolGenes(nIndex + 1)
-         If tInput.nSignal <> enuAISignalType.SignalShort Then
+         If tInput.nSignal <> modAITypes.enuAISignalType.enuShort Then
             If tInput.bDisabledLong Then
                If sDisabledLongs.Length = 0 Then sDisabledLongs = sDisabledLongs + "Disabled genes: "
                sDisabledLongs = sDisabledLongs + CStr(nIndex + 1) + ", "
             End If
          End If
 
-         If tInput.nSignal <> enuAISignalType.SignalLong Then
+         If tInput.nSignal <> modAITypes.enuAISignalType.enuLong Then
             If tInput.bDisabledShort Then
                If sDisabledShorts.Length = 0 Then sDisabledShorts = sDisabledShorts + "Disabled genes: "
                sDisabledShorts = sDisabledShorts + CStr(nIndex + 1) + ", "
@@ -587,11 +587,11 @@ Partial Friend Class frmBlockGA
 		For i = 1 To nSize
          tInput = mcolGenes(i)
          Select Case tInput.nType
-            Case VelnoMex.modAITypes.enuAIMeasurementType.RuleBright
+            Case VelnoMex.modAITypes.enuAIMeasurementType.enuBinary
                dPermutations = dPermutations * (2 + nDontCare)
-            Case VelnoMex.modAITypes.enuAIMeasurementType.RuleDiscrete, VelnoMex.modAITypes.enuAIMeasurementType.SpecialColors
+            Case VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary, VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
                dPermutations = dPermutations * (moGA.Discretization + nDontCare)
-            Case VelnoMex.modAITypes.enuAIMeasurementType.RuleNormal
+            Case VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
                dPermutations = dPermutations * (3 + nDontCare)
          End Select
       Next
@@ -611,19 +611,19 @@ Partial Friend Class frmBlockGA
       Dim asngRulesFoundShort() As Single = Nothing
 
       Select Case moGA.FitnessType
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftProfitPerTrade
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eProfitPerTrade
             sFitness = TL("Profit per Trade")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftAPR
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eAPR
             sFitness = TL("APR")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftHitRate
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eHitRate
             sFitness = TL("Hit Rate")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.ftSNR
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eSignalToNoise
             sFitness = TL("Signal To Noise Ratio")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.etProfitVsExcursion
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eExcursion
             sFitness = TL("Profit vs.Excursion")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.etSignalVsWild
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eWilders
             sFitness = TL("Signal vs. Wilders Risk")
-         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.enuFitnessOmnilanguage
+         Case VTGeneticAlgorithmSolver110.CGeneticAlgorithm.enuFitnessType.eFormula
             sFitness = TL("OmniLanguage Formula")
          Case Else
             sFitness = "?"

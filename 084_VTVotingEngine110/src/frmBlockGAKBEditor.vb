@@ -68,7 +68,7 @@ Friend Class frmBlockGAKBEditor
 
             ctlGAAccuracy.Initialize(nCannedSetting, atCannedSettings, False, oGA, colGenes)
             ' Must follow the ShowLong load, because the editor opens on that side.
-            ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+            ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
 
             If .LoadData("KBEditor", "SelectedGene", True) Then
                 optSelectedGene.Checked = True
@@ -230,7 +230,7 @@ Friend Class frmBlockGAKBEditor
 
                 If mbInitialized Then
                     ' The editor and every statistic depend on the side, so both are rebuilt.
-                    ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+                    ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
                     DisplayStats()
                 End If
             End If
@@ -332,8 +332,8 @@ Friend Class frmBlockGAKBEditor
                             ' signal, which hides it here and leaves it on the other side. A gene
                             ' already marked for the other side is dropped from the array, and
                             ' later genes are renumbered.
-                            If matGenes(nDeleteGene).nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined Then
-                                matGenes(nDeleteGene).nSignal = CType(IIf(mbShowLong, VelnoMex.modAITypes.enuAISignalType.Long, VelnoMex.modAITypes.enuAISignalType.Short), VelnoMex.modAITypes.enuAISignalType)
+                            If matGenes(nDeleteGene).nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth Then
+                                matGenes(nDeleteGene).nSignal = CType(IIf(mbShowLong, VelnoMex.modAITypes.enuAISignalType.enuLong, VelnoMex.modAITypes.enuAISignalType.enuShort), VelnoMex.modAITypes.enuAISignalType)
                             Else
                                 For j = nDeleteGene To uBound - 1
                                     matGenes(j) = matGenes(j + 1)
@@ -345,7 +345,7 @@ Friend Class frmBlockGAKBEditor
                         End If
                     Next i
 
-                    ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+                    ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
                     InitPlotList()
                     DisplayStats()
 
@@ -367,9 +367,9 @@ Friend Class frmBlockGAKBEditor
             sTemp = String.Empty
 
             Select Case nType
-                Case VelnoMex.modAITypes.enuAIMeasurementType.Measurement : AddMeasurement()
-                Case VelnoMex.modAITypes.enuAIMeasurementType.Boolean : AddBoolean()
-                Case VelnoMex.modAITypes.enuAIMeasurementType.System : AddSystem()
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous : AddMeasurement()
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuBinary : AddBoolean()
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas : AddSystem()
             End Select
             ' Runs even after a cancelled dialog, which resets the plot choice to entry 0.
             InitPlotList()
@@ -408,43 +408,43 @@ Friend Class frmBlockGAKBEditor
             sCode = "Return " & g.sFormula
             ' The script is saved only so the formula can be compiled and checked. It is deleted
             ' again after the compile, whether or not the compile succeeded.
-            sCreationAlert = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.NormFunction, sName, sScriptName, sCode, True)
+            sCreationAlert = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.enuFloatFunc, sName, sScriptName, sCode, True)
 
-            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.SignalsGAEngine, sName, False, False, False, True, Nothing, sError)
+            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.enuCompileStrategies, sName, False, False, False, True, Nothing, sError)
 
             If sError IsNot Nothing AndAlso sError.Trim.Length > 0 Then
                 aVBAErrors = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sError)
-                VTVBA110.CIDE.DeleteFailedScripts(aVBAErrors, ZenveLor.enumVBAScriptType.NormFunction, sName)
+                VTVBA110.CIDE.DeleteFailedScripts(aVBAErrors, ZenveLor.enumVBAScriptType.enuFloatFunc, sName)
                 sMsg = VTVBA110.CIDE.ConvertErrorMsgIntoString(aVBAErrors, False, True, "AI block")
                 MsgBox(ZenveLor.modLocalize.TL("This measurement input has compiling errors: %1", vbNewLine & sMsg & vbNewLine), MsgBoxStyle.Exclamation, ZenveLor.modLocalize.TL("Compile error"))
 
             Else
                 ' Formula inputs get a tolerance of -1.
                 g.nTolerance = -1
-                g.nType = VelnoMex.modAITypes.enuAIMeasurementType.Measurement
+                g.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
                 ' The new input's column goes one past the current last gene's column on each
                 ' side. AddGeneToKBs picks its tables from mbShowLong, so the flag is flipped for
                 ' the second side and then restored.
-                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.Measurement))
+                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous))
 
                 mbShowLong = Not mbShowLong
-                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.Measurement))
+                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous))
                 mbShowLong = Not mbShowLong
 
                 ' Undefined means the gene belongs to both the long and the short side.
-                g.nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined
+                g.nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth
                 ' The array grows only after both KBs are changed, because GetInputIndex above
                 ' must see the old gene list.
                 ReDim Preserve matGenes(index + 1)
                 g.nNumber = index + 1
                 matGenes(index + 1) = g
 
-                ctlAIEditor1.Initialize(matGenes, sName, msVBABaseName, False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+                ctlAIEditor1.Initialize(matGenes, sName, msVBABaseName, False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
                 DisplayStats()
             End If
 
             'Delete the script
-            VTVBA110.CIDE.DeleteScript(sScriptName, ZenveLor.enumVBAScriptType.NormFunction, sName)
+            VTVBA110.CIDE.DeleteScript(sScriptName, ZenveLor.enumVBAScriptType.enuFloatFunc, sName)
 
         End If
     End Sub
@@ -473,36 +473,36 @@ Friend Class frmBlockGAKBEditor
 
             'Save the script
             sCode = "Return " & g.sFormula
-            sCreationAlert = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.MarketFunction, sName, sScriptName, sCode, True)
+            sCreationAlert = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.enuFloatFunc, sName, sScriptName, sCode, True)
 
-            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.SignalsGAEngine, sName, False, False, False, True, Nothing, sError)
+            VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.enuCompileStrategies, sName, False, False, False, True, Nothing, sError)
 
             If sError IsNot Nothing AndAlso sError.Trim.Length > 0 Then
                 aVBAErrors = VTVBA110.CIDE.GetFailedFileVBAErrorMsg(sError)
-                VTVBA110.CIDE.DeleteFailedScripts(aVBAErrors, ZenveLor.enumVBAScriptType.MarketFunction, sName)
+                VTVBA110.CIDE.DeleteFailedScripts(aVBAErrors, ZenveLor.enumVBAScriptType.enuFloatFunc, sName)
                 sMsg = VTVBA110.CIDE.ConvertErrorMsgIntoString(aVBAErrors, False, True, "AI block")
                 MsgBox(ZenveLor.modLocalize.TL("This boolean input has compiling errors: %1", vbNewLine & sMsg & vbNewLine), MsgBoxStyle.Exclamation, ZenveLor.modLocalize.TL("Compile error"))
 
             Else
                 g.nTolerance = -1
-                g.nType = VelnoMex.modAITypes.enuAIMeasurementType.Boolean
-                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.Boolean))
+                g.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary
+                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuBinary))
 
                 mbShowLong = Not mbShowLong
-                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.Boolean))
+                AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuBinary))
                 mbShowLong = Not mbShowLong
 
-                g.nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined
+                g.nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth
                 ReDim Preserve matGenes(index + 1)
                 g.nNumber = index + 1
                 matGenes(index + 1) = g
 
-                ctlAIEditor1.Initialize(matGenes, sName, msVBABaseName, False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+                ctlAIEditor1.Initialize(matGenes, sName, msVBABaseName, False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
                 DisplayStats()
             End If
 
             'Delete the script
-            VTVBA110.CIDE.DeleteScript(sScriptName, ZenveLor.enumVBAScriptType.MarketFunction, sName)
+            VTVBA110.CIDE.DeleteScript(sScriptName, ZenveLor.enumVBAScriptType.enuFloatFunc, sName)
         End If
     End Sub
 
@@ -518,7 +518,7 @@ Friend Class frmBlockGAKBEditor
             Dim g As TypeInput
             systmsDlg.GetValues(g.sFormula, systms, g.nTolerance, g.sSymbol)
             g.oSystem = systms(0)
-            g.nType = VelnoMex.modAITypes.enuAIMeasurementType.System
+            g.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas
             index = matGenes.Length - 1
 
             sFormula = g.sFormula
@@ -536,18 +536,18 @@ Friend Class frmBlockGAKBEditor
             End If
             If g.nTolerance > 0 Then sFormula &= "[" & CStr(g.nTolerance) & "]"
 
-            AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.System))
+            AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas))
 
             mbShowLong = Not mbShowLong
-            AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.System))
+            AddGeneToKBs(modAIUtils.GetInputIndex(matGenes, index, mbShowLong) + 1, CInt(VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas))
             mbShowLong = Not mbShowLong
 
-            g.nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined
+            g.nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth
             ReDim Preserve matGenes(index + 1)
             g.nNumber = index + 1
             matGenes(index + 1) = g
 
-            ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, VelnoMex.modAITypes.enuAIType.BuySellHoldOnly, False, True, mbShowLong, False, Nothing)
+            ctlAIEditor1.Initialize(matGenes, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, True, mbShowLong, False, Nothing)
             DisplayStats()
 
         End If
@@ -980,8 +980,8 @@ Friend Class frmBlockGAKBEditor
                 For i = 1 To matGenes.Length - 1
                     ' Genes disabled on this side, and not marked as removed from it, are forced
                     ' to -1, so rules that use them are left out of every statistic.
-                    If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Long, _
-                        matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Short)) Then
+                    If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong, _
+                        matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort)) Then
                         sSql &= IIf(sSql.LastIndexOf("WHERE") > 0, " AND ", " WHERE ") & "Gene" & GetInputIndex(matGenes, i, mbShowLong) & " = -1"
                     End If
                 Next
@@ -1106,8 +1106,8 @@ Friend Class frmBlockGAKBEditor
             End With
 
             For i = 1 To matGenes.Length - 1
-                If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Long, _
-                        matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Short)) Then
+                If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong, _
+                        matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort)) Then
                     sSql &= IIf(sSql.LastIndexOf("WHERE") > 0, " AND ", " WHERE ") & "Gene" & GetInputIndex(matGenes, i, mbShowLong) & " = -1"
                 End If
             Next
@@ -1169,8 +1169,8 @@ Friend Class frmBlockGAKBEditor
             End With
 
             For i = 1 To matGenes.Length - 1
-                If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Long, _
-                    matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.Short)) Then
+                If CBool(IIf(mbShowLong, matGenes(i).bDisabledLong AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong, _
+                    matGenes(i).bDisabledShort AndAlso matGenes(i).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort)) Then
                     sSql &= " AND Gene" & GetInputIndex(matGenes, i, mbShowLong) & " = -1"
                 End If
             Next
@@ -1218,9 +1218,9 @@ Friend Class frmBlockGAKBEditor
         For i = 1 To matGenes.Length - 1
             oType = matGenes(i)
 
-            If (oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined Or _
-                (mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Short) Or _
-                (Not mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Long)) Then
+            If (oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth Or _
+                (mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuShort) Or _
+                (Not mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuLong)) Then
 
                 ' A bin plot is drawn only when the chosen gene is active on this side. Otherwise
                 ' the last branch draws an empty bin plot.
@@ -1250,9 +1250,9 @@ Friend Class frmBlockGAKBEditor
         If nDeleteGene > 0 Then
             'Get the number of bins
             Select Case matGenes(nType - 1).nType
-                Case VelnoMex.modAITypes.enuAIMeasurementType.Boolean : nBinRules = 3
-                Case VelnoMex.modAITypes.enuAIMeasurementType.Measurement, VelnoMex.modAITypes.enuAIMeasurementType.Indicator : nBinRules = mnDiscretization + 1
-                Case VelnoMex.modAITypes.enuAIMeasurementType.System : nBinRules = 4
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuBinary : nBinRules = 3
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous, VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous : nBinRules = mnDiscretization + 1
+                Case VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas : nBinRules = 4
             End Select
 
             ReDim fUsage(nBinRules)
@@ -1307,9 +1307,9 @@ Friend Class frmBlockGAKBEditor
             For i = 1 To matGenes.Length - 1
                 oType = matGenes(i)
 
-                If (oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Undefined Or _
-                    (mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Short) Or _
-                    (Not mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.Long)) Then
+                If (oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuBoth Or _
+                    (mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuShort) Or _
+                    (Not mbShowLong And oType.nSignal = VelnoMex.modAITypes.enuAISignalType.enuLong)) Then
 
                     If chkUsage.Checked And chkFitness.Checked Then
                         Call CalculateStats(i, False, 0.0F, fFitness, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F)

@@ -493,8 +493,8 @@ Friend Class frmBlockGASignals
         lstDynamicStep.Items.Add(ZenveLor.modLocalize.TL("Biyearly"))
         lstDynamicStep.Items.Add(ZenveLor.modLocalize.TL("Yearly"))
 
-        Me.ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.aiSignal, False, False, True, False, Nothing)
-        Me.ctlAIDataFilters1.Initialize(colFilters, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Filter", False, VelnoMex.modAITypes.enuAIType.aiSignal, True, False, True, False, Nothing)
+        Me.ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, False, True, False, Nothing)
+        Me.ctlAIDataFilters1.Initialize(colFilters, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Filter", False, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, True, False, True, False, Nothing)
         Dim nFitnessType As Integer
         Me.ctlAITarget1.Initialize(IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Target", oStopNBar, oStopNPP, oGA.FitnessType, True, False, nFitnessType, sVBATargetLong, sVBATargetShort, Nothing)
 

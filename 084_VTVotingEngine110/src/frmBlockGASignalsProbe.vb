@@ -161,11 +161,11 @@ Friend Class frmBlockGASignalsProbe
             lblTarget.Text = TL("Target: Next Pivot Point")
 
             Select Case oStopNPP.Term
-                Case ZenveLor.enuTerm.eShort
+                Case ZenveLor.enuTerm.enuTermShort
                     lblTargetInfo.Text = "Term: Short"
-                Case ZenveLor.enuTerm.eMedium
+                Case ZenveLor.enuTerm.enuTermMedium
                     lblTargetInfo.Text = "Term: Medium"
-                Case ZenveLor.enuTerm.eLong
+                Case ZenveLor.enuTerm.enuTermLong
                     lblTargetInfo.Text = "Term: Long"
             End Select
 
@@ -229,8 +229,8 @@ Friend Class frmBlockGASignalsProbe
 
             ' VB's And binds tighter than Or, so this reads (long probe And gene is not
             ' short-only) Or (short probe And gene is not long-only).
-            If Me.moProbe.LongSig And oInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eShort _
-                    Or Me.moProbe.LongSig = False And oInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eLong Then
+            If Me.moProbe.LongSig And oInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort _
+                    Or Me.moProbe.LongSig = False And oInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong Then
 
                 ' Reset on every kept gene so that a code matching no branch shows an empty cell,
                 ' not the previous gene's text.

@@ -293,7 +293,7 @@ Friend Class frmBlockRTTrading
             End If
 
             ' Add the time controls
-            mdelAddParam(New String() {Nothing, Nothing, "Time Controls"}, ZenveLor.enuFieldType.IsCheckBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Time Controls"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -309,7 +309,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the start hour.
-            mdelAddParam(New String() {Nothing, Nothing, "Start Hour"}, ZenveLor.enuFieldType.IsTextBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Start Hour"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -325,7 +325,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the start minute.
-            mdelAddParam(New String() {Nothing, Nothing, "Start Minute"}, ZenveLor.enuFieldType.IsTextBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Start Minute"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -341,7 +341,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the End hour.
-            mdelAddParam(New String() {Nothing, Nothing, "End Hour"}, ZenveLor.enuFieldType.IsTextBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "End Hour"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -357,7 +357,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the End minute.
-            mdelAddParam(New String() {Nothing, Nothing, "End Minute"}, ZenveLor.enuFieldType.IsTextBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "End Minute"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -373,7 +373,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the signal quality checkbox.
-            mdelAddParam(New String() {Nothing, Nothing, "Signal Quality"}, ZenveLor.enuFieldType.IsCheckBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Signal Quality"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -389,7 +389,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the quality value trackbar.
-            mdelAddParam(New String() {Nothing, Nothing, "Signal Quality Value"}, ZenveLor.enuFieldType.IsSlider, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Signal Quality Value"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -405,7 +405,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the trend confirmation checkbox.
-            mdelAddParam(New String() {Nothing, Nothing, "Trend Confirmation"}, ZenveLor.enuFieldType.IsCheckBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Trend Confirmation"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -421,7 +421,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the trend confirmation trackbar.
-            mdelAddParam(New String() {Nothing, Nothing, "Trend Confirmation Value"}, ZenveLor.enuFieldType.IsSlider, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Trend Confirmation Value"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -437,7 +437,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the higher timeframe trend confirmation checkbox.
-            mdelAddParam(New String() {Nothing, Nothing, "Higher Timeframe Trend Confirmation"}, ZenveLor.enuFieldType.IsCheckBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Higher Timeframe Trend Confirmation"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -453,7 +453,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the timeframe value combobox.
-            mdelAddParam(New String() {Nothing, Nothing, "Timeframe"}, ZenveLor.enuFieldType.IsTextBox, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Timeframe"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
@@ -484,7 +484,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             ' Add the Higher Timeframe Trend Confirmation Value trackbar.
-            mdelAddParam(New String() {Nothing, Nothing, "Higher Timeframe Trend Confirmation Value"}, ZenveLor.enuFieldType.IsSlider, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Higher Timeframe Trend Confirmation Value"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)

@@ -189,7 +189,7 @@ Friend Class frmBlockScore
                 OFrmScoreSettings.GetValues(mcolInputs, moStopNBar, moStopNPP, mnTargetType, mbRetrain, mbShowLong, moLongNN, moShortNN, mfParameter, msVBATargetLong, msVBATargetShort, mbCollect)
 
                 ' The editor is reloaded because GetValues may have replaced mcolInputs.
-                ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, enuAIType.RegularAI, False, False, True, False, Nothing)
+                ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.enuNeuralNetwork, False, False, True, False, Nothing)
 
                 ' The lists are rebuilt, keeping the current selections where they still exist.
                 If mcolInputs.Count > 0 Then
@@ -264,7 +264,7 @@ Friend Class frmBlockScore
             mbNNResetLong = mbNNResetLong Or OFrmScoreAnalysis.NNReset(True)
             mbNNResetShort = mbNNResetShort Or OFrmScoreAnalysis.NNReset(False)
 
-            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, enuAIType.RegularAI, False, False, True, False, Nothing)
+            ctlAIEditor1.Initialize(mcolInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.enuNeuralNetwork, False, False, True, False, Nothing)
 
             oIni = New CIni(msPath, msUniqueID)
             ' Input lists are saved to the INI only for a side that has been reset in this
@@ -359,7 +359,7 @@ Friend Class frmBlockScore
             ' The third element is the parameter name passed to the delegate; the first two are
             ' left Nothing.
             vParams = New String() {Nothing, Nothing, "Long Cutoff"}
-            mdelAddParam.Invoke(vParams, enuFieldType.Numeric, False, 0, 0, 0)
+            mdelAddParam.Invoke(vParams, enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEstimationPath)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEstimationPath, True)
@@ -377,7 +377,7 @@ Friend Class frmBlockScore
             If mdelAddParam Is Nothing Then Exit Sub
 
             vParams = New String() {Nothing, Nothing, "Short Cutoff"}
-            mdelAddParam.Invoke(vParams, enuFieldType.Numeric, False, 0, 0, 0)
+            mdelAddParam.Invoke(vParams, enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEstimationPath)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEstimationPath, True)
@@ -394,7 +394,7 @@ Friend Class frmBlockScore
             If mdelAddParam Is Nothing Then Exit Sub
 
             vParams = New String() {Nothing, Nothing, "Ingore Samples"}
-            mdelAddParam.Invoke(vParams, enuFieldType.Choice, False, 0, 0, 0)
+            mdelAddParam.Invoke(vParams, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEstimationPath)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEstimationPath, True)
@@ -447,7 +447,7 @@ Friend Class frmBlockScore
             If mdelAddParam Is Nothing Then Exit Sub
 
             vParams = New String() {Nothing, Nothing, "Cluster Method"}
-            mdelAddParam.Invoke(vParams, enuFieldType.Choice, False, 0, 0, 0)
+            mdelAddParam.Invoke(vParams, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEstimationPath)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEstimationPath, True)
@@ -466,7 +466,7 @@ Friend Class frmBlockScore
             If mdelAddParam Is Nothing Then Exit Sub
 
             vParams = New String() {Nothing, Nothing, "Filter Type"}
-            mdelAddParam.Invoke(vParams, enuFieldType.Choice, False, 0, 0, 0)
+            mdelAddParam.Invoke(vParams, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEstimationPath)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sEstimationPath, True)
@@ -564,7 +564,7 @@ Friend Class frmBlockScore
 
         txtIgnore.Text = nIgnoreSamples
 
-        ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, enuAIType.RegularAI, False, False, True, False, Nothing)
+        ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", True, modAITypes.enuAIType.enuNeuralNetwork, False, False, True, False, Nothing)
 
         txtLongCutoff.Text = fLongCutoff.ToString
         txtShortCutoff.Text = fShortCutoff.ToString
@@ -646,7 +646,7 @@ Friend Class frmBlockScore
 			oConn.Open()
 			
 			lstSymbol.Items.Clear()
-			If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.SymbolDependent, sSymbols, Nothing, Nothing) Then
+			If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuSymbol, sSymbols, Nothing, Nothing) Then
 				
 				msSymbol = sSelectedSymbol
 				
@@ -699,7 +699,7 @@ Friend Class frmBlockScore
             oConn.Open()
 
             lstDate.Items.Clear()
-            If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.DateDependent, Nothing, dDates, Nothing) Then
+            If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuDate, Nothing, dDates, Nothing) Then
 
                 mdDate = dSelectedDate
 
@@ -753,7 +753,7 @@ Friend Class frmBlockScore
 			oConn.Open()
 			
 			lstIndividual.Items.Clear()
-            If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.IndividualDependent, Nothing, Nothing, nIndividuals) Then
+            If moLongNN.GetTrainedNets(oConn, msUniqueID, CNeuralNetwork.enuNetworkType.enuIndividual, Nothing, Nothing, nIndividuals) Then
 				
 				mnIndividual = nSelectedIndividual
 				

@@ -183,7 +183,7 @@ Friend Class frmBlockScoreAnalysis
             mbLongReset = True
         End If
 
-        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, enuAIType.AIT_All_Inputs, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
+        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
         ctlAIEditor1.EnableCopyPaste = False
         ctlAIStats1.Initialize()
 
@@ -567,7 +567,7 @@ Friend Class frmBlockScoreAnalysis
         Try
             If mbShowLong <> optLongs.Checked Then
                 mbShowLong = optLongs.Checked
-                ctlAIEditor1.Initialize(mcolInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, enuAIType.AIT_All_Inputs, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
+                ctlAIEditor1.Initialize(mcolInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
                 ctlAIEditor1.EnableCopyPaste = mbLongReset And mbShortReset
 
                 If mbInitialized Then
@@ -641,7 +641,7 @@ Friend Class frmBlockScoreAnalysis
                 End If
                 For i As Integer = 1 To mcolInputs.Count
                     Dim tInput As TypeInput = CType(mcolInputs.Item(i), TypeInput)
-                    If IIf(mbShowLong, tInput.nSignal <> enuAISignalType.AISS_ShortOnly, tInput.nSignal <> enuAISignalType.AISS_LongOnly) Then
+                    If IIf(mbShowLong, tInput.nSignal <> modAITypes.enuAISignalType.enuShort, tInput.nSignal <> modAITypes.enuAISignalType.enuLong) Then
                         DisplayStats(i, False)
                     End If
                 Next
@@ -1099,7 +1099,7 @@ Friend Class frmBlockScoreAnalysis
                     j = 0
                     For n = 1 To mcolInputs.Count
                         tAIInput = CType(mcolInputs.Item(n), TypeInput)
-                        If IIf(mbShowLong, tAIInput.nSignal <> enuAISignalType.AISS_ShortOnly, tAIInput.nSignal <> enuAISignalType.AISS_LongOnly) Then
+                        If IIf(mbShowLong, tAIInput.nSignal <> modAITypes.enuAISignalType.enuShort, tAIInput.nSignal <> modAITypes.enuAISignalType.enuLong) Then
                             nParam = IIf(n = nInput, nSample, i)
                             ' j counts only the inputs this side's network uses, so it is the
                             ' network column. n is the collection number, and that is what gets
@@ -1326,7 +1326,7 @@ Friend Class frmBlockScoreAnalysis
 
         For nInput = 1 To mcolInputs.Count
             tInput = CType(mcolInputs.Item(nInput), TypeInput)
-            If IIf(mbShowLong, tInput.nSignal <> enuAISignalType.AISS_ShortOnly, tInput.nSignal <> enuAISignalType.AISS_LongOnly) Then
+            If IIf(mbShowLong, tInput.nSignal <> modAITypes.enuAISignalType.enuShort, tInput.nSignal <> modAITypes.enuAISignalType.enuLong) Then
                 If (afMin(nInput) <= nMinParam) OrElse (afMax(nInput) < nMaxParam) OrElse (afMax(nInput) - afMin(nInput) < nDeltaMaxParam) Then
                     ReDim Preserve anList(nCount)
                     anList(nCount) = nInput
@@ -1352,7 +1352,7 @@ Friend Class frmBlockScoreAnalysis
 
         For i As Integer = 1 To mcolInputs.Count
             tInput = CType(mcolInputs.Item(i), TypeInput)
-            If IIf(mbShowLong, tInput.nSignal <> enuAISignalType.AISS_ShortOnly, tInput.nSignal <> enuAISignalType.AISS_LongOnly) Then
+            If IIf(mbShowLong, tInput.nSignal <> modAITypes.enuAISignalType.enuShort, tInput.nSignal <> modAITypes.enuAISignalType.enuLong) Then
                 If tInput.nNumber > nIndex Then Return nNetworkIndex
                 nNetworkIndex += 1
             End If

@@ -274,7 +274,7 @@ Friend Class frmBlockScoring
 
             ' Only a long-only network is copied, because the copy always runs from the "-L"
             ' tables to the "-S" tables.
-            If moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.eboLongOnly Then
+            If moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuLong Then
                 MsgBox(TL("Train the network for Longs only to use this feature!"), MsgBoxStyle.Exclamation, TL("NN Score Block"))
                 Exit Sub
             End If
@@ -342,7 +342,7 @@ Friend Class frmBlockScoring
 
         ' The child controls are loaded before the database check, and the check needs msPath and
         ' msUniqueID set just above.
-        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, VelnoMex.modAITypes.enuAIType.eaigInputClass, False, False, True, False, mdelAddParam)
+        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, VelnoMex.modAITypes.enuAIType.enuNeuralNetwork, False, False, True, False, mdelAddParam)
         ctlAITarget1.Initialize(IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Target", oStopNBar, oStopNPP, nTargetType, False, bResearch, fParameter, sVBATargetLong, sVBATargetShort, mdelAddParam)
         ctlNNSettings1.Initialize(oLongNN, oShortNN, bShowLong, True, bResearch, mdelAddParam)
 

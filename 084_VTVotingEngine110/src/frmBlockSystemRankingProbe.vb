@@ -156,8 +156,8 @@ Friend Class frmBlockSystemRankingProbe
                 ' Only a block equal to nRec sets the Signal column. The loop stops at the first
                 ' block past nRec, so later entries are never examined.
                 If nBlockNums(nTrack) = nRec Then
-                    If VelnoMex.modSignals.SigSign(nLBPNums(nTrack)) = enuSigSign.slLong Then r.Item(2) = "1"
-                    If VelnoMex.modSignals.SigSign(nLBPNums(nTrack)) = enuSigSign.slShort Then r.Item(2) = "-1"
+                    If VelnoMex.modSignals.SigSign(nLBPNums(nTrack)) = enuSigSign.enuLong Then r.Item(2) = "1"
+                    If VelnoMex.modSignals.SigSign(nLBPNums(nTrack)) = enuSigSign.enuShort Then r.Item(2) = "-1"
                 ElseIf nBlockNums(nTrack) > nRec Then
                     Exit For
                 End If

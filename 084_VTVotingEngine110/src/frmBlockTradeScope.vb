@@ -130,7 +130,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Short Segment Bottom"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Short Segment Bottom"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -142,7 +142,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Short Segment Top"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Short Segment Top"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -154,7 +154,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Long Segment Bottom"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Long Segment Bottom"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -166,7 +166,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Long Segment Top"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Long Segment Top"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -178,7 +178,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Short Cutoff Bottom"}, ZenveLor.enuFieldType.PM_SINGLE, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Short Cutoff Bottom"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -190,7 +190,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Short Cutoff Top"}, ZenveLor.enuFieldType.PM_SINGLE, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Short Cutoff Top"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -202,7 +202,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Long Cutoff Bottom"}, ZenveLor.enuFieldType.PM_SINGLE, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Long Cutoff Bottom"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -214,7 +214,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Long Cutoff Top"}, ZenveLor.enuFieldType.PM_SINGLE, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Long Cutoff Top"}, ZenveLor.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -226,7 +226,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Long Min Samples"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Long Min Samples"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -238,7 +238,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Short Min Samples"}, ZenveLor.enuFieldType.PM_INT32, False, 0, 0, 0)
+            mdelAddParam(New String() {Nothing, Nothing, "Short Min Samples"}, ZenveLor.enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
@@ -254,7 +254,7 @@ Friend Class frmBlockTradeScope
 
         Try
             If mdelAddParam Is Nothing Then Exit Sub
-            mdelAddParam(New String() {Nothing, Nothing, "Symbol Based"}, ZenveLor.enuFieldType.PM_BOOLEAN, True, -1, 0, 1)
+            mdelAddParam(New String() {Nothing, Nothing, "Symbol Based"}, ZenveLor.enuFieldType.enuFieldTypeBoolean, True, -1, 0, 1)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)

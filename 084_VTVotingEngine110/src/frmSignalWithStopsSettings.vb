@@ -167,7 +167,7 @@ Public Class frmSignalWithStopsSettings
             SaveSettings()
 
             'Set current settings as default
-            moPicture.SetDefaultSettings(ZenveLor.enuGraphType.cogtSignalWithStops, moSignal.GetSettings())
+            moPicture.SetDefaultSettings(ZenveLor.enuGraphType.enuGraphTypeSignal, moSignal.GetSettings())
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & _

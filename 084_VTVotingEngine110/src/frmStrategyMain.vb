@@ -341,7 +341,7 @@ Friend Class frmStrategyMain
             GetStrategyObjects(CtlStrategyFlowChart.BlockTree, colSystemsUsed, colStopsUsed)
 
             'Initialize Omniscans.
-            If Not goOmniScans.IsInitialized Then goOmniScans.Initialize("", enuSymbolType.Stock, False)
+            If Not goOmniScans.IsInitialized Then goOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
 
             oUploadStrategySettings.Initialize(System.IO.Path.GetFileNameWithoutExtension(CtlStrategyFlowChart.StrategyPath), goOmniScans.GetOmniScansLists(False), colSystemsUsed, colStopsUsed)
             If oUploadStrategySettings.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Exit Sub
@@ -512,8 +512,8 @@ Friend Class frmStrategyMain
         For Each oStep As ZenveLor.ITradeStep In oTradePlan.TradePlanTemplate.LongPlan.Steps
             For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                 For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                    If oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.MarketOrder AndAlso _
-                    oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder Then
+                    If oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.enuMarket AndAlso _
+                    oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.enuMarketOpen Then
                         Return True
                     End If
                 Next
@@ -522,8 +522,8 @@ Friend Class frmStrategyMain
         For Each oStep As ZenveLor.ITradeStep In oTradePlan.TradePlanTemplate.ShortPlan.Steps
             For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                 For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                    If oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.MarketOrder AndAlso _
-                    oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder Then
+                    If oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.enuMarket AndAlso _
+                    oOrder.OrderType <> ZenveLor.IOrder.enuOrderType.enuMarketOpen Then
                         Return True
                     End If
                 Next
@@ -542,8 +542,8 @@ Friend Class frmStrategyMain
             For Each oStep As ZenveLor.ITradeStep In oTemplate.LongPlan.Steps
                 For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                     For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOrder Then
-                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder
+                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarket Then
+                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarketOpen
                         End If
                     Next
                 Next
@@ -551,8 +551,8 @@ Friend Class frmStrategyMain
             For Each oStep As ZenveLor.ITradeStep In oTemplate.ShortPlan.Steps
                 For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                     For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOrder Then
-                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder
+                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarket Then
+                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarketOpen
                         End If
                     Next
                 Next
@@ -565,8 +565,8 @@ Friend Class frmStrategyMain
             For Each oStep As ZenveLor.ITradeStep In oTemplate.LongPlan.Steps
                 For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                     For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOrder Then
-                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder
+                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarket Then
+                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarketOpen
                         End If
                     Next
                 Next
@@ -574,8 +574,8 @@ Friend Class frmStrategyMain
             For Each oStep As ZenveLor.ITradeStep In oTemplate.ShortPlan.Steps
                 For Each oCondition As ZenveLor.ITradeCondition In oStep.Conditions
                     For Each oOrder As ZenveLor.ITradePlanOrder In oCondition.Orders
-                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOrder Then
-                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.MarketOnOpenOrder
+                        If oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarket Then
+                            oOrder.OrderType = ZenveLor.IOrder.enuOrderType.enuMarketOpen
                         End If
                     Next
                 Next
@@ -633,7 +633,7 @@ Friend Class frmStrategyMain
 
         Try
             'Delete all of the irrelevant tables/queries from the strategy
-            oDataTable = oADOConnection.Connection.GetOleDbSchemaTable(System.Data.OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
+            oDataTable = oADOConnection.Connection.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
             For Each oDataRow In oDataTable.Rows
                 sTableName = CStr(oDataRow("TABLE_NAME"))
 
@@ -683,7 +683,7 @@ Friend Class frmStrategyMain
         oXMLwrite.WriteAttributeString("DataStartDate", DateFormatToUS(dStartDate))
         oXMLwrite.WriteAttributeString("StrategyFile", strategyName)
         oXMLwrite.WriteAttributeString("SymbolsUsedInStrategyBlocks", sSymbolsUsedInStrategyBlocks)
-        oXMLwrite.WriteAttributeString("Periodicity", If(goGlobals.MainPeriodicity = enuPeriodicity.HeikinAshi, "HeikinAshi", "Daily"))
+        oXMLwrite.WriteAttributeString("Periodicity", If(goGlobals.MainPeriodicity = enuPeriodicity.enuPeriodHeikinAshi, "HeikinAshi", "Daily"))
         oXMLwrite.WriteAttributeString("Direction", sSystemDirection)
         oXMLwrite.WriteAttributeString("Type", sSystemType)
         oXMLwrite.WriteAttributeString("Mechanical", TIIf(bMechanical, "1", "0"))
@@ -712,7 +712,7 @@ Friend Class frmStrategyMain
     Public Sub SaveStrategyAs(ByVal oTree As CVotingTree, ByVal sStrategyPath As String)
         ' Each block's timeframes are replaced by a single Daily entry with multiplier 1 before
         ' its settings are saved. The count passed in is the array length, 1.
-        Dim eaTF() As enuPeriodicity = {enuPeriodicity.Daily}
+        Dim eaTF() As enuPeriodicity = {enuPeriodicity.enuPeriodDaily}
         Dim naMult() As Short = {1}
         For Each oS As CStrategyBlockBase In oTree.GetStrategies.Values
             'Save periodicity As daily by default for all newly saved strategies.

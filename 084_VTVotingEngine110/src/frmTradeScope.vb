@@ -287,7 +287,7 @@ Friend Class frmTradeScope
 
                         ' Recompiles the TradeScope script project under the new name once its
                         ' tables are converted.
-                        CIDE.GetInstance().Compile(enuVBACompileProject.prjTradeScope, moTradeScope.Name, False, False, False, True, DateTime.MinValue, sScript)
+                        CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileTradeScopes, moTradeScope.Name, False, False, False, True, DateTime.MinValue, sScript)
                     End If
                 End If
 

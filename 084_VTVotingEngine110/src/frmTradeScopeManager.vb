@@ -217,7 +217,7 @@ Friend Class frmTradeScopeManager
         Call VelnoMex.CGrid.InitGrid(tdbTradeScopes)
         Call VelnoMex.CGrid.LoadGrid(oIni, tdbTradeScopes, nWidth)
 
-        moGridScopes = New VelnoMex.CGrid(tdbTradeScopes, VelnoMex.CGrid.enuMultiSelect.NotAllowed, False)
+        moGridScopes = New VelnoMex.CGrid(tdbTradeScopes, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectNone, False)
         tdbTradeScopes.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
         tdbTradeScopes.AllowColSelect = False
         ' Name and Description are read-only, so the Enabled check box is the only value edited in

@@ -64,19 +64,19 @@ Public Class frmUploadStrategySettings
             ' The list order is market lists first, then the listed watch lists in input order,
             ' then system lists sorted by name.
             For Each oOmniList As IOmniScansList In colOmniScanLists
-                If oOmniList.ListType = IOmniScansList.enuListType.Market Then
+                If oOmniList.ListType = IOmniScansList.enuListType.enuSystemList Then
                     cmbSymbolListToRunOn.Items.Add(New ListItem(oOmniList, oOmniList.Name))
                 End If
             Next
 
             For Each oOmniList As IOmniScansList In colOmniScanLists
-                If oOmniList.ListType = IOmniScansList.enuListType.NonSystem AndAlso colOmniWatchListIds.Contains(CInt(oOmniList.Id)) Then
+                If oOmniList.ListType = IOmniScansList.enuListType.enuCustomList AndAlso colOmniWatchListIds.Contains(CInt(oOmniList.Id)) Then
                     cmbSymbolListToRunOn.Items.Add(New ListItem(oOmniList, oOmniList.Name))
                 End If
             Next
 
             For Each oOmniList As IOmniScansList In colOmniScanLists
-                If oOmniList.ListType = IOmniScansList.enuListType.NonSystem AndAlso colSystemListIds.Contains(CInt(oOmniList.Id)) Then
+                If oOmniList.ListType = IOmniScansList.enuListType.enuCustomList AndAlso colSystemListIds.Contains(CInt(oOmniList.Id)) Then
                     ' SortedList.Add throws on a duplicate key, so two system lists with the same
                     ' name end Initialize here, before a list is selected and the code lists are
                     ' filled.

@@ -30,11 +30,11 @@ Friend Class frmVotingAdvisor
 
         ' The panel is cut to the picture plus the visible badge, so the form height below only
         ' counts what shows.
-        If enuType = enuSignal.Long Then
+        If enuType = enuSignals.enuSignalsLong Then
             lblLong.Visible = True
             lblShort.Visible = False
             pnlAdvisor.Height = picAdvisor.Height + lblLong.Height
-        ElseIf enuType = enuSignal.Short Then
+        ElseIf enuType = enuSignals.enuSignalsShort Then
             lblLong.Visible = False
             lblShort.Visible = True
             pnlAdvisor.Height = picAdvisor.Height + lblShort.Height
@@ -239,7 +239,7 @@ Friend Class frmVotingAdvisor
             oLabel.Top = nHeight
             oLabel.Size = lblPrice.Size
             ' Currency symbols show prices and cash flow to 5 decimals, others to 2.
-            If aoOrderTradePlan(i).nSymbolType = ZenveLor.enuSymbolType.Currency Then
+            If aoOrderTradePlan(i).nSymbolType = ZenveLor.enuSymbolType.enuCurrency Then
                 oLabel.Text = sCurrency & Math.Round(aoOrderTradePlan(i).fPrice, 5).ToString
             Else
                 oLabel.Text = sCurrency & Math.Round(aoOrderTradePlan(i).fPrice, 2).ToString
@@ -252,7 +252,7 @@ Friend Class frmVotingAdvisor
             oLabel.Left = lblNet.Left
             oLabel.Top = nHeight
             oLabel.Size = lblNet.Size
-            If aoOrderTradePlan(i).nSymbolType = ZenveLor.enuSymbolType.Currency Then
+            If aoOrderTradePlan(i).nSymbolType = ZenveLor.enuSymbolType.enuCurrency Then
                 oLabel.Text = sCurrency & Math.Round(nNETCashFlow, 5).ToString
             Else
                 oLabel.Text = sCurrency & Math.Round(nNETCashFlow, 2).ToString

@@ -72,9 +72,9 @@ Public Module modAIUtils
 				nSignal = dtInputs.Rows(n)("Signal")
 				nType = dtInputs.Rows(n)("Type")
 				sCompare = dtInputs.Rows(n)("Measurement")
-				If nAIType = VelnoMex.modAITypes.enuAIType.eAI_Condition Then
+				If nAIType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 					sCondition = dtInputs.Rows(n)("Condition")
-				ElseIf nAIType = VelnoMex.modAITypes.enuAIType.eAI_GeneticAlgorithm Then
+				ElseIf nAIType = VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm Then
 					bRequired = dtInputs.Rows(n)("Req")
 					If Not bDataFilters Then
 						bDisabledLong = dtInputs.Rows(n)("DisabledLong")
@@ -82,7 +82,7 @@ Public Module modAIUtils
 						nIterationsLong = dtInputs.Rows(n)("IterationsLong")
 						nIterationsShort = dtInputs.Rows(n)("IterationsShort")
 					End If
-				ElseIf nAIType = VelnoMex.modAITypes.enuAIType.eAI_DataModelling Then
+				ElseIf nAIType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 					tBinSettings.nBinningMethod = dtInputs.Rows(n)("Method")
 					tBinSettings.nNumBinsSamples = dtInputs.Rows(n)("BinsSamples")
 					tBinSettings.fMinBin = dtInputs.Rows(n)("Min")
@@ -131,7 +131,7 @@ Public Module modAIUtils
 							For r = 0 To oSystem.NumParameters - 1
 								' Internal-calculation and strategy-breakout parameters keep the
 								' system's own values. Their rows are still counted by position.
-								If Not oSystem.ParameterType(r) = ZenveLor.enuParamType.eInternalCalculation And Not oSystem.ParameterType(r) = ZenveLor.enuParamType.eStrategyMGMTBreakout Then
+								If Not oSystem.ParameterType(r) = ZenveLor.enuParamType.enuParamTypePlot And Not oSystem.ParameterType(r) = ZenveLor.enuParamType.enuParamTypeString Then
 									oSystem.ParameterValue(r) = dvInputs(r)("Value")
 								End If
 							Next
@@ -175,25 +175,25 @@ Public Module modAIUtils
 				' index, so rows and collection must stay in the same order.
 				sScriptName = sBaseName & CStr(nNumber + 1)
 				Select Case CInt(dtInputs.Rows(nNumber)("Type"))
-					Case VelnoMex.modAITypes.enuAIMeasurementType.eAI_Condition
+					Case VelnoMex.modAITypes.enuAIMeasurementType.enuBinary
 						' A data-modelling AI used outside a strategy gets the data-specific
 						' script types; every other AI gets the plain condition or float types.
 						' Index inputs need no script because their values come from a system.
-						sScriptBody = VTVBA110.CIDE.SaveScript(IIf(nType = VelnoMex.modAITypes.enuAIType.eAI_DataModelling And bStrategy = False, ZenveLor.enumVBAScriptType.eAI_Data_Measurement, ZenveLor.enumVBAScriptType.eAI_Condition), sProject, sScriptName, "Return " & sCompare, True)
-					Case VelnoMex.modAITypes.enuAIMeasurementType.eAI_Value
-						sScriptBody = VTVBA110.CIDE.SaveScript(IIf(nType = VelnoMex.modAITypes.enuAIType.eAI_DataModelling And bStrategy = False, ZenveLor.enumVBAScriptType.eAI_Data_Value, ZenveLor.enumVBAScriptType.eAI_Float_Value), sProject, sScriptName, "Return " & sCompare, True)
-					Case VelnoMex.modAITypes.enuAIMeasurementType.eAI_Index
+						sScriptBody = VTVBA110.CIDE.SaveScript(IIf(nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork And bStrategy = False, ZenveLor.enumVBAScriptType.enuMeasurement, ZenveLor.enumVBAScriptType.enuBoolFunc), sProject, sScriptName, "Return " & sCompare, True)
+					Case VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
+						sScriptBody = VTVBA110.CIDE.SaveScript(IIf(nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork And bStrategy = False, ZenveLor.enumVBAScriptType.enuFloatFunc, ZenveLor.enumVBAScriptType.enuFloatFunc), sProject, sScriptName, "Return " & sCompare, True)
+					Case VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary
 						'continue below
 				End Select
 
-				If nType = VelnoMex.modAITypes.enuAIType.eAI_Condition Then
+				If nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 					sCompare = dtInputs.Rows(nNumber)("Condition")
 					If sCompare <> "" Then
 						' The last four characters of sBaseName are replaced by "Condition". For
 						' example, "XYZ_Meas" and row 2 give "XYZ_Condition3". sBaseName must be
 						' at least four characters long.
 						sScriptName = sBaseName.Remove(sBaseName.Length - 4) & "Condition" & CStr(nNumber + 1)
-						sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.eAI_Condition, sProject, sScriptName, "Return " & sCompare, True)
+						sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.enuBoolFunc, sProject, sScriptName, "Return " & sCompare, True)
 					End If
 				End If
 			Next
@@ -201,18 +201,18 @@ Public Module modAIUtils
 			' The target scripts are named sVBARootName & "TargetLong" / "TargetShort". VBATarget
 			' rebuilds these names from its own path argument.
 			If Not sVBATargetLong Is Nothing AndAlso sVBATargetLong.Length <> 0 Then
-				sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.eAI_Float_Value, sProject, sVBARootName & "TargetLong", "Return " & sVBATargetLong, True)
+				sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.enuFloatFunc, sProject, sVBARootName & "TargetLong", "Return " & sVBATargetLong, True)
 			End If
 			If Not sVBATargetShort Is Nothing AndAlso sVBATargetShort.Length <> 0 Then
-				sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.eAI_Float_Value, sProject, sVBARootName & "TargetShort", "Return " & sVBATargetShort, True)
+				sScriptBody = VTVBA110.CIDE.SaveScript(ZenveLor.enumVBAScriptType.enuFloatFunc, sProject, sVBARootName & "TargetShort", "Return " & sVBATargetShort, True)
 			End If
 
 			' When bCompile is False, sError stays Nothing, so the function reports True.
 			If bCompile Then
 				If bStrategy = True Then
-					VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.eVBACompileStrategyScript, sProject, False, False, False, False, Date.MinValue, sError)
+					VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.enuCompileStrategies, sProject, False, False, False, False, Date.MinValue, sError)
 				Else
-					VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.eVBACompileSystemScript, sProject, False, False, False, False, Date.MinValue, sError)
+					VTVBA110.CIDE.GetInstance.Compile(ZenveLor.enuVBACompileProject.enuCompileUserDefined, sProject, False, False, False, False, Date.MinValue, sError)
 				End If
 			End If
 			If sError Is Nothing OrElse sError.Length = 0 Then
@@ -248,7 +248,7 @@ Public Module modAIUtils
 				drv = dvInputs.AddNew
 				drv("Number") = tInput.nNumber
 				drv("Measurement") = tInput.sFormula
-				If nType = VelnoMex.modAITypes.enuAIType.eAI_Condition Then
+				If nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 					drv("Condition") = tInput.sCondition
 				End If
 				drv("Symbol") = tInput.sSymbol
@@ -257,7 +257,7 @@ Public Module modAIUtils
 				drv("Tolerance") = tInput.nTolerance
 				drv("Signal") = tInput.nSignal
 				drv("Type") = tInput.nType
-				If nType = VelnoMex.modAITypes.enuAIType.eAI_GeneticAlgorithm Then
+				If nType = VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm Then
 					drv("Req") = tInput.bRequired
 					If Not bDataFilters Then
 						drv("DisabledLong") = tInput.bDisabledLong
@@ -266,7 +266,7 @@ Public Module modAIUtils
 						drv("IterationsShort") = tInput.nIterationsShort
 					End If
 				End If
-				If nType = VelnoMex.modAITypes.enuAIType.eAI_DataModelling Then
+				If nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 					drv("Method") = tInput.tBinSettings.nBinningMethod
 					drv("BinsSamples") = tInput.tBinSettings.nNumBinsSamples
 					drv("Min") = tInput.tBinSettings.fMinBin
@@ -372,7 +372,7 @@ Public Module modAIUtils
 			nEndRec = nStartRec + nNumRec - 1
 			nNumInputs = colInputs.Count
 
-			If nType = VelnoMex.modAITypes.enuAIType.eAI_Condition Then
+			If nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 				ReDim abData(nNumInputs, nEndRec)
 			End If
 			ReDim afData(nNumInputs, nEndRec)
@@ -392,16 +392,16 @@ Public Module modAIUtils
 					' The long probe skips short-only inputs and the short probe skips long-only
 					' ones. Each probe therefore holds only the inputs that apply to its side, in
 					' input order.
-					If Not oProbe Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup Then
-						oProbe.AIResults.Add(tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Series, afData(nInput, oProbe.Rec), True)
+					If Not oProbe Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort Then
+						oProbe.AIResults.Add(tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous, afData(nInput, oProbe.Rec), True)
 					End If
-					If Not oProbeShort Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup Then
-						oProbeShort.AIResults.Add(tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Series, afData(nInput, oProbeShort.Rec), True)
+					If Not oProbeShort Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong Then
+						oProbeShort.AIResults.Add(tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous, afData(nInput, oProbeShort.Rec), True)
 					End If
 				End If
 			Next
 
-			If nType = VelnoMex.modAITypes.enuAIType.eAI_Condition Then
+			If nType = VelnoMex.modAITypes.enuAIType.enuNeuralNetwork Then
 				For nInput = 1 To nNumInputs
 					tInput = colInputs.Item(nInput)
 					' An input without a condition counts as passed on every record.
@@ -416,10 +416,10 @@ Public Module modAIUtils
 						Else
 							UploadInputData(oDPInput, oDP.ArrDate, tInput, colTimeFrames, nStartRec, nEndRec, nInput, sBaseName, True, abData, afData)
 
-							If Not oProbe Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup Then
+							If Not oProbe Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort Then
 								oProbe.AIResults.Item(nInput - 1).ConditionResult = abData(nInput, oProbe.Rec)
 							End If
-							If Not oProbeShort Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup Then
+							If Not oProbeShort Is Nothing And tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong Then
 								oProbeShort.AIResults.Item(nInput - 1).ConditionResult = abData(nInput, oProbeShort.Rec)
 							End If
 						End If
@@ -451,13 +451,13 @@ Public Module modAIUtils
 			sDisabledShort = ""
 			For nInput = 0 To colGenes.Count - 1
 				tInput = colGenes.Item(nInput + 1)
-				If tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup Then 'do not filter on inputs used only for shorts
+				If tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort Then 'do not filter on inputs used only for shorts
 					If tInput.bDisabledLong Then
 						sDisabledLong = sDisabledLong & "Gene" & CStr(nCountLong + 1) & " = -1 AND "
 					End If
 					nCountLong += 1
 				End If
-				If tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup Then 'do not filter on inputs used only for longs
+				If tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong Then 'do not filter on inputs used only for longs
 					If tInput.bDisabledShort Then
 						sDisabledShort = sDisabledShort & "Gene" & CStr(nCountShort + 1) & " = -1 AND "
 					End If
@@ -580,7 +580,7 @@ Public Module modAIUtils
 		Dim oIndicators As New VTIndi110.CIndicatorLib
 		Dim oFuncBool As VTVBA110.CVBAFuncBool, oFuncFloat As VTVBA110.CVBAFuncFloat
 
-		If tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Condition Or bCondition Then
+		If tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary Or bCondition Then
 			If bCondition Then
 				' These names must match those written by SaveInputScripts: base & index, and for
 				' conditions the base with its last four characters replaced by "Condition".
@@ -613,7 +613,7 @@ Public Module modAIUtils
 					Return IIf(abCond(nExitAge), 1, 0)
 				End If
 			End If
-		ElseIf tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Value Then
+		ElseIf tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous Then
 			oFuncFloat = New VTVBA110.CVBAFuncFloat(sBaseName & nInput)
 			bOK = oFuncFloat.GetFloatData(oDP, oIndicators, afCond)
 			oFuncFloat.Dispose()
@@ -626,7 +626,7 @@ Public Module modAIUtils
 					Return afCond(nExitAge)
 				End If
 			End If
-		ElseIf tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Series Or tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Index Then
+		ElseIf tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous Or tInput.nType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary Then
 			' LoadSystem resizes afData itself, so the Nothing passed in by per-record calls is
 			' acceptable.
 			LoadSystem(tInput.oSystem, oDP, 0, oDP.NumRec, tInput.nIndexSystemMeas, tInput.nTolerance, oIndicators, afData)
@@ -704,10 +704,10 @@ Public Module modAIUtils
 
 			' Only long and short signals are kept; every other signal value becomes 0.
 			For n = nStartRec To nStartRec + nNumRec - 1
-				If CInt(vSigs.GetValue(n)) = ZenveLor.enuSignals.eLong Then
-					anSig(n) = ZenveLor.enuSignals.eLong
-				ElseIf CInt(vSigs.GetValue(n)) = ZenveLor.enuSignals.eShort Then
-					anSig(n) = ZenveLor.enuSignals.eShort
+				If CInt(vSigs.GetValue(n)) = ZenveLor.enuSignals.enuSignalsLong Then
+					anSig(n) = ZenveLor.enuSignals.enuSignalsLong
+				ElseIf CInt(vSigs.GetValue(n)) = ZenveLor.enuSignals.enuSignalsShort Then
+					anSig(n) = ZenveLor.enuSignals.enuSignalsShort
 				Else
 					anSig(n) = 0
 				End If
@@ -728,9 +728,9 @@ Public Module modAIUtils
 			' run. Bars outside any run become 0, even when a measurement is loaded.
 			For n = nStartRec To nStartRec + nNumRec - 1
 				If nTolerance > 0 Then
-					If anSig(n) = ZenveLor.enuSignals.eLong Or anSig(n) = ZenveLor.enuSignals.eShort Then
+					If anSig(n) = ZenveLor.enuSignals.enuSignalsLong Or anSig(n) = ZenveLor.enuSignals.enuSignalsShort Then
 						For p = n To Math.Min(n + nTolerance, nStartRec + nNumRec - 1)
-							If p > n And (anSig(p) = ZenveLor.enuSignals.eLong Or anSig(p) = ZenveLor.enuSignals.eShort) Then Exit For
+							If p > n And (anSig(p) = ZenveLor.enuSignals.enuSignalsLong Or anSig(p) = ZenveLor.enuSignals.enuSignalsShort) Then Exit For
 							If nSystemMeas <> -1 Then
 								afDataTemp(p) = afData(n)
 							Else
@@ -827,7 +827,7 @@ Public Module modAIUtils
 		Try
 			For nInput = 1 To colInputs.Count
 				tInput = colInputs.Item(nInput)
-				If tInput.nSignal <> CInt(IIf(bLong, VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup, VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup)) Then nCount += 1 'only copy non long-only or short-only inputs
+				If tInput.nSignal <> CInt(IIf(bLong, VelnoMex.modAITypes.enuAISignalType.enuShort, VelnoMex.modAITypes.enuAISignalType.enuLong)) Then nCount += 1 'only copy non long-only or short-only inputs
 			Next
 
 			CountInputs = nCount
@@ -870,7 +870,7 @@ Public Module modAIUtils
 
 		Try
 			For n = 1 To atInputs.Length - 1
-				If CBool(IIf(bLong, atInputs(n).nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup, atInputs(n).nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup)) Then 'only copy non long-only or short-only inputs
+				If CBool(IIf(bLong, atInputs(n).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort, atInputs(n).nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong)) Then 'only copy non long-only or short-only inputs
 					If atInputs(n).nNumber > nIndex Then
 						Return nNewIndex
 					Else
@@ -940,7 +940,7 @@ Public Module modAIUtils
 			anResult = Nothing
 			For nInput = 1 To colInputs.Count
 				tInput = colInputs.Item(nInput)
-				If CBool(IIf(bLong, tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup, tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup)) Then 'only copy non long-only or short-only inputs
+				If CBool(IIf(bLong, tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuShort, tInput.nSignal <> VelnoMex.modAITypes.enuAISignalType.enuLong)) Then 'only copy non long-only or short-only inputs
 					ReDim Preserve anResult(0 To nIndex)
 					anResult(nIndex) = tInput.nType
 					nIndex += 1
@@ -968,7 +968,7 @@ Public Module modAIUtils
 			'Run binary search
 			nIndex = System.Array.BinarySearch(anVotedRec, nRec)
 			If nIndex >= 0 Then
-				Return CInt(anVotedSig.GetValue(nIndex)) = CInt(IIf(bLong, ZenveLor.enuSignals.eLong, ZenveLor.enuSignals.eShort))
+				Return CInt(anVotedSig.GetValue(nIndex)) = CInt(IIf(bLong, ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort))
 			Else
 				Return False
 			End If
@@ -985,7 +985,7 @@ Public Module modAIUtils
 			' element.
 			ReDim Preserve anRec(0 To nSig), anSig(0 To nSig)
 			anRec(nSig) = nRec
-			anSig(nSig) = IIf(bLong, ZenveLor.enuSignals.eLong, ZenveLor.enuSignals.eShort)
+			anSig(nSig) = IIf(bLong, ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort)
 			nSig += 1
 		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeException)
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeException, False)
@@ -1042,7 +1042,7 @@ Public Module modAIUtils
 		Dim sNativeException As String = String.Empty
 
 		Dim p As Integer, sFullTable As String
-		Dim rs As System.Data.OleDb.OleDbDataReader, sSQL As String
+		Dim rs As OleDb.OleDbDataReader, sSQL As String
 		Dim nNumber As Integer, sMeasurement As String, nNumParam1 As Integer, nNumParam2 As Integer
 		Dim oSystem As ZenveLor.CSystemBase
 		Dim bChangesMade As Boolean
@@ -1051,11 +1051,11 @@ Public Module modAIUtils
 
 		Try
 			Select Case nAIType
-				Case VelnoMex.modAITypes.enuAIType.eAI_Condition
+				Case VelnoMex.modAITypes.enuAIType.enuNeuralNetwork
 					sFullTable = sUniqueID & "_Variables"
-				Case VelnoMex.modAITypes.enuAIType.eAI_GeneticAlgorithm
+				Case VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm
 					sFullTable = sUniqueID & CStr(IIf(bDataFilters, "_DataFilters", "_GAGenes"))
-				Case VelnoMex.modAITypes.enuAIType.eAI_Train
+				Case VelnoMex.modAITypes.enuAIType.enuNeuralNetwork
 					sFullTable = sUniqueID & "_NNInputs"
 			End Select
 
@@ -1126,14 +1126,14 @@ Public Module modAIUtils
 		nNumParam = oSystem.NumParameters
 		ReDim asParams(0 To nNumParam - 1), afParamValues(0 To nNumParam - 1)
 		For p = 0 To nNumParam - 1
-			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.eInternalCalculation And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.eStrategyMGMTBreakout Then
+			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypePlot And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypeString Then
 				asParams(p) = oSystem.ParameterName(p)
 				afParamValues(p) = oSystem.ParameterFixedValue(p)
 			End If
 		Next
 
 		For p = 0 To nNumParam - 1
-			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.eInternalCalculation And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.eStrategyMGMTBreakout Then
+			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypePlot And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypeString Then
 				sSQL = "INSERT INTO [" & sUniqueID & "_SystemParams] ([Number], [Parameter], [ParameterName], [Value])" & _
 				" VALUES (" & CStr(nNumber) & ", " & CStr(p) & ", '" & VelnoMex.modDBUtils.SQLFixup(asParams(p)) & "', " _
 				& VelnoMex.modDBUtils.NumericToUS(afParamValues(p)) & ")"
@@ -1230,7 +1230,7 @@ Public Module modAIUtils
 			oStop.ParameterValue(n) = oIni.LoadData(oStop.Name, "Param_" & n, oStop.ParameterFixedValue(n))
 		Next
 		If oStop.TermUsed Then
-			oStop.Term = oIni.LoadData(oStop.Name, "Term", ZenveLor.enuTerm.eTermGoodTilCancel)
+			oStop.Term = oIni.LoadData(oStop.Name, "Term", ZenveLor.enuTerm.enuTermNone)
 		End If
 	End Sub
 
@@ -1269,8 +1269,8 @@ Public Module modAIUtils
 
 		Try
 			ReDim anSig(0 To oDP.NumRec - 1)
-			anSig(nRec) = IIf(bLong, ZenveLor.enuSignals.eLong, ZenveLor.enuSignals.eShort)
-			eEntryType = IIf(bLong, ZenveLor.ITradePlan.enuEntryType.eLongEntry, ZenveLor.ITradePlan.enuEntryType.eShortEntry)
+			anSig(nRec) = IIf(bLong, ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort)
+			eEntryType = IIf(bLong, ZenveLor.ITradePlan.enuEntryType.enuLongs, ZenveLor.ITradePlan.enuEntryType.enuShorts)
 			If bTradePlan Then
 				oTradePlans.GetStops(oDP, anSig, nRec, oSymbol, tSettings, sUniqueID, sStrategyName, eEntryType, aoTradePlans)
 			Else
@@ -1793,7 +1793,7 @@ Public Module modAIUtils
 							' A bars-ago offset is appended as "[n]".
 							If nBarsAgo1 <> 0 Then sName &= "[" & CStr(nBarsAgo1) & "]"
 
-							nNewType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Value
+							nNewType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
 
 							bHasFormula = (CStr(dt3.Rows(nInput)("Measurement2")).Length > 0)
 							If bHasFormula Then
@@ -1834,7 +1834,7 @@ Public Module modAIUtils
 								' Only ">" and "<" turn the formula into a condition; any other
 								' operator keeps a value input.
 								If sOperator = ">" Or sOperator = "<" Then
-									nNewType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Condition
+									nNewType = VelnoMex.modAITypes.enuAIMeasurementType.enuBinary
 								End If
 							End If
 
@@ -1878,7 +1878,7 @@ Public Module modAIUtils
 							nTolerance = -1
 							bForceAddFormula = bChangeFormula1 Or bChangeFormula2 Or bChangeFormula3
 							If bForceAddFormula Then
-								nType = VelnoMex.modAITypes.enuAISignalType.eAI_LongSetup 'long setup
+								nType = VelnoMex.modAITypes.enuAISignalType.enuLong 'long setup
 								sName = CStr(IIf(bChangeFormula1, sShortName1, oIndicator1.ShortName))
 								sName &= CStr(IIf(bUseAll1, "", GetParameters(afParameters1, bHasEnum1, aoEnumList1, anEnumIndex1, aoArrayIndex1, IsIndicator(sName)))) & _
 								CStr(IIf(nBarsAgo1 <> 0, "[" & CStr(nBarsAgo1) & "]", ""))
@@ -1899,7 +1899,7 @@ Public Module modAIUtils
 
 								'Add Short measurement
 								nCount += 1
-								nType = VelnoMex.modAITypes.enuAISignalType.eAI_ShortSetup 'short setup
+								nType = VelnoMex.modAITypes.enuAISignalType.enuShort 'short setup
 								sName = CStr(IIf(bChangeFormula1, sShortMeasurement1, oIndicator1.ShortName))
 								sName &= CStr(IIf(bUseAllMeas1, "", GetParameters(afParameters1, bHasEnum1, aoEnumList1, anEnumIndex1, aoArrayIndex1, IsIndicator(sName)))) & _
 								CStr(IIf(nBarsAgo1 <> 0, "[" & CStr(nBarsAgo1) & "]", ""))
@@ -1933,9 +1933,9 @@ Public Module modAIUtils
 								' "System.Measurement" becomes an index input; a bare system name
 								' becomes a series input. The old NumBarsAgo1 value is reused as
 								' the tolerance.
-								nNewType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Index 'series ->index
+								nNewType = VelnoMex.modAITypes.enuAIMeasurementType.enuTrinary 'series ->index
 							Else
-								nNewType = VelnoMex.modAITypes.enuAIMeasurementType.eAI_Series
+								nNewType = VelnoMex.modAITypes.enuAIMeasurementType.enuContinuous
 							End If
 
 							nTolerance = dt3.Rows(nInput)("NumBarsAgo1")

@@ -132,7 +132,7 @@ Public Module modSDK
             End If
 
             oItem = CVotingEngineLib.CreatePlottableObject(asFiles(i), sProgID)
-            If nType = ZenveLor.enumVBAScriptType.eStopScript Then
+            If nType = ZenveLor.enumVBAScriptType.enuStop Then
                 sName = oItem.ShortName
             Else
                 sName = oItem.Name
@@ -792,25 +792,25 @@ Public Module modSDK
             bFound = False
 
             Select Case nType
-                Case ZenveLor.enuPlotType.epIndicators
+                Case ZenveLor.enuPlotType.enuPlotTypeIndicator
                     If gcolAllIndicators.ContainsValue(sProgId) Then
                         sName = gcolAllIndicators.GetKey(gcolAllIndicators.IndexOfValue(sProgId))
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epSystems
+                Case ZenveLor.enuPlotType.enuPlotTypeSystem
                     If gcolAllSystems.ContainsValue(sProgId) Then
                         sName = gcolAllSystems.GetKey(gcolAllSystems.IndexOfValue(sProgId))
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epMeasurements
+                Case ZenveLor.enuPlotType.enuPlotTypeMeasurement
                     If gcolAllMeasurements.ContainsValue(sProgId) Then
                         sName = gcolAllMeasurements.GetKey(gcolAllMeasurements.IndexOfValue(sProgId))
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epAll
+                Case ZenveLor.enuPlotType.enuPlotTypeNone
 
             End Select
             Return sName
@@ -832,25 +832,25 @@ Public Module modSDK
             bFound = False
 
             Select Case nType
-                Case ZenveLor.enuPlotType.epIndicators
+                Case ZenveLor.enuPlotType.enuPlotTypeIndicator
                     If gcolAllIndicators.ContainsKey(sName) Then
                         sProgId = gcolAllIndicators(sName)
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epSystems
+                Case ZenveLor.enuPlotType.enuPlotTypeSystem
                     If gcolAllSystems.ContainsKey(sName) Then
                         sProgId = gcolAllSystems(sName)
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epMeasurements
+                Case ZenveLor.enuPlotType.enuPlotTypeMeasurement
                     If gcolAllMeasurements.ContainsKey(sName) Then
                         sProgId = gcolAllMeasurements(sName)
                         bFound = True
                     End If
 
-                Case ZenveLor.enuPlotType.epAll
+                Case ZenveLor.enuPlotType.enuPlotTypeNone
 
             End Select
             Return sProgId

@@ -108,22 +108,22 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 }
                 else
                 {
-                    aeSymbolFields[0] = enuField.FieldOpen;
+                    aeSymbolFields[0] = enuField.enuFieldOpen;
                     aoSymbolFieldVals[0] = barRecords[nCurDay].Open;
 
-                    aeSymbolFields[1] = enuField.FieldHigh;
+                    aeSymbolFields[1] = enuField.enuFieldHigh;
                     aoSymbolFieldVals[1] = barRecords[nCurDay].High;
 
-                    aeSymbolFields[2] = enuField.FieldLow;
+                    aeSymbolFields[2] = enuField.enuFieldLow;
                     aoSymbolFieldVals[2] = barRecords[nCurDay].Low;
 
-                    aeSymbolFields[3] = enuField.FieldClose;
+                    aeSymbolFields[3] = enuField.enuFieldClose;
                     aoSymbolFieldVals[3] = barRecords[nCurDay].Close;
 
-                    aeSymbolFields[4] = enuField.FieldLast;
+                    aeSymbolFields[4] = enuField.enuFieldLast;
                     aoSymbolFieldVals[4] = barRecords[nCurDay].Close;
 
-                    aeSymbolFields[5] = enuField.FieldVolume;
+                    aeSymbolFields[5] = enuField.enuFieldVolume;
                     aoSymbolFieldVals[5] = barRecords[nCurDay].Volume;
                 }
 
@@ -142,15 +142,15 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                     nField = 6;	//after the price fields set above
                 }
 
-                aeSymbolFields[nField] = enuField.FieldPrevClose;
+                aeSymbolFields[nField] = enuField.enuFieldPrevClose;
                 aoSymbolFieldVals[nField] = dPrevDayPrice;
                 nField++;
 
-                aeSymbolFields[nField] = enuField.FieldWeek_52_Low;
+                aeSymbolFields[nField] = enuField.enuField52WeekLow;
                 aoSymbolFieldVals[nField] = barData.CompInfo.Low52;
                 nField++;
 
-                aeSymbolFields[nField] = enuField.FieldWeek_52_High;
+                aeSymbolFields[nField] = enuField.enuField52WeekHigh;
                 aoSymbolFieldVals[nField] = barData.CompInfo.High52;
                 nField++;
 
@@ -175,7 +175,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                         dataRequest.Symbol.ServerSymbol.LowPrice = (double)aoSymbolFieldVals[2];
                         dataRequest.Symbol.ServerSymbol.LastPrice = (double)aoSymbolFieldVals[3];
                         dataRequest.Symbol.ServerSymbol.ClosePrice = (double)aoSymbolFieldVals[3];
-                        if (dataRequest.Symbol.Type == enuSymbolType.Forex)
+                        if (dataRequest.Symbol.Type == enuSymbolType.enuSymbolTypeForex)
                             dataRequest.Symbol.ServerSymbol.Volume = 0; //Nanexx appears to always send 0
                         else
                             dataRequest.Symbol.ServerSymbol.Volume = (uint)(long)aoSymbolFieldVals[5]; //cast is correct, silly value marshaling..
@@ -191,11 +191,11 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                             dataRequest.Symbol.ServerSymbol.LastPrice, dataRequest.Symbol.ServerSymbol.ClosePrice,
                             dataRequest.Symbol.ServerSymbol.PrevPrice, dataRequest.Symbol.ServerSymbol.Volume);
 
-                        aeSymbolFields[nField] = enuField.FieldNet;
+                        aeSymbolFields[nField] = enuField.enuFieldNet;
                         aoSymbolFieldVals[nField] = dataRequest.Symbol.ServerSymbol.Net;
                         nField++;
 
-                        aeSymbolFields[nField] = enuField.FieldNetPctDouble;
+                        aeSymbolFields[nField] = enuField.enuFieldNetPct;
                         aoSymbolFieldVals[nField] = dataRequest.Symbol.ServerSymbol.NetPct;
                         nField++;
                     }
@@ -243,8 +243,8 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                         // Only minute bars, and forex bars of day or longer, are converted from
                         // server time to local time. Other daily, weekly and monthly dates stay as
                         // the server gives them.
-                        if (dataRequest.Periodicity == enuPeriodicity.eHistData_Min ||
-                            (dataRequest.Symbol.Type == enuSymbolType.Forex && dataRequest.Periodicity >= enuPeriodicity.eHistData_Day))
+                        if (dataRequest.Periodicity == enuPeriodicity.enuPeriodMinutes ||
+                            (dataRequest.Symbol.Type == enuSymbolType.enuSymbolTypeForex && dataRequest.Periodicity >= enuPeriodicity.enuPeriodDaily))
                         {
                             oDateTime = DateTimeToLocal( dateTime );
                         }
@@ -279,7 +279,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                                 arLows[nNumRecs] = (float)barRecords[i].Low;
                                 arCloses[nNumRecs] = (float)barRecords[i].Close;
                                 //for weekly history, use value from SYMBOL_UPDATE, if present
-                                if (dataRequest.Periodicity == enuPeriodicity.eHistData_Week &&
+                                if (dataRequest.Periodicity == enuPeriodicity.enuPeriodWeekly &&
                                     i == barData.Header.NumBars - 1 && arCloses[nNumRecs] == 0.0)
                                 {
                                     if (dataRequest.Symbol.ServerSymbol != null &&
@@ -289,7 +289,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                                     }
                                 }
                                 //no volume for forex bars above intraday periodicity
-                                if (dataRequest.Symbol.Type == enuSymbolType.Forex && dataRequest.Periodicity != enuPeriodicity.eHistData_Min && dataRequest.Periodicity != enuPeriodicity.eHistData_Tick)
+                                if (dataRequest.Symbol.Type == enuSymbolType.enuSymbolTypeForex && dataRequest.Periodicity != enuPeriodicity.enuPeriodMinutes && dataRequest.Periodicity != enuPeriodicity.enuPeriodTicks)
                                 {
                                     arVolumes[nNumRecs] = 0;
                                 }
@@ -298,7 +298,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                                     arVolumes[nNumRecs] = barRecords[i].Volume;
                                 }
                                 //if this is an index and there is no O/H/L, then set it to close.
-                                if (dataRequest.Periodicity != enuPeriodicity.eHistData_Min && barData.Header.Symbol.StartsWith("/") && (arOpens[nNumRecs] == 0 && arHighs[nNumRecs] == 0 && arLows[nNumRecs] == 0))
+                                if (dataRequest.Periodicity != enuPeriodicity.enuPeriodMinutes && barData.Header.Symbol.StartsWith("/") && (arOpens[nNumRecs] == 0 && arHighs[nNumRecs] == 0 && arLows[nNumRecs] == 0))
                                 {
                                     arOpens[nNumRecs] = arLows[nNumRecs] = arHighs[nNumRecs] = arCloses[nNumRecs];
                                 }
@@ -311,7 +311,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 // Descending weekly data is reversed to ascending order, but only within the
                 // filled range. arDates is not reversed, so arDates[0] still holds the first
                 // received date.
-                if (nNumRecs > 0 && dataRequest.Periodicity == enuPeriodicity.eHistData_Week && mHistorySettings.WeeklyDataDesc)
+                if (nNumRecs > 0 && dataRequest.Periodicity == enuPeriodicity.enuPeriodWeekly && mHistorySettings.WeeklyDataDesc)
                 {
                     Array.Reverse(arDateTimes, 0, nNumRecs);
                     Array.Reverse(arOpens, 0, nNumRecs);
@@ -329,7 +329,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 {
                     DateTime dt;
                     //for forex/omniquote data, the request needs to end at exactly the time of the first bar (because it will come from the RT feed).
-                    if (dataRequest.Symbol.Type == enuSymbolType.Forex && dataRequest.Periodicity >= enuPeriodicity.eHistData_Day)
+                    if (dataRequest.Symbol.Type == enuSymbolType.enuSymbolTypeForex && dataRequest.Periodicity >= enuPeriodicity.enuPeriodDaily)
                     {
                         // Forex daily and longer ends at the first bar's time plus 30 minutes.
                         // Example: 17:00 becomes 17:30.
@@ -341,7 +341,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                         //we want to be sure we get this new bar but we don't want to request an entire year of data
                         //just in case OmniData changes their updateseconds... figure that EOD will never
                         //catch any bars before, say, 3pm for even the nastiest futures market...
-                        dt = (dataRequest.Periodicity == enuPeriodicity.eHistData_Min) ? arDates[0].AddMinutes(-dataRequest.DownloadCompression).AddHours(1) : arDates[0];
+                        dt = (dataRequest.Periodicity == enuPeriodicity.enuPeriodMinutes) ? arDates[0].AddMinutes(-dataRequest.DownloadCompression).AddHours(1) : arDates[0];
                     }
                     if (!RequestNanexxData(dataRequest, dt, true))
                     {
@@ -549,13 +549,13 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
     {
         switch (nPeriod)
         {
-            case enuPeriodicity.eHistData_Day:
+            case enuPeriodicity.enuPeriodDaily:
                 return "D"; // dlDaily
-            case enuPeriodicity.eHistData_Week:
+            case enuPeriodicity.enuPeriodWeekly:
                 return "W"; // dlWeekly
-            case enuPeriodicity.eHistData_Month:
+            case enuPeriodicity.enuPeriodMonthly:
                 return "M"; // dlMonthly
-            case enuPeriodicity.eHistData_Min:
+            case enuPeriodicity.enuPeriodMinutes:
                 // Minute periods are sent as the bare compression number, and TimeFrameFromNanexx
                 // parses any non D/W/M code back as minutes. A non-numeric code makes short.Parse
                 // throw.
@@ -571,19 +571,19 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
         switch (sNanexxTimeframe)
         {
             case "D":
-                nPeriod = enuPeriodicity.eHistData_Day;
+                nPeriod = enuPeriodicity.enuPeriodDaily;
                 nCompression = 1;
                 break;
             case "W":
-                nPeriod = enuPeriodicity.eHistData_Week;
+                nPeriod = enuPeriodicity.enuPeriodWeekly;
                 nCompression = 1;
                 break;
             case "M":
-                nPeriod = enuPeriodicity.eHistData_Month;
+                nPeriod = enuPeriodicity.enuPeriodMonthly;
                 nCompression = 1;
                 break;
             default:
-                nPeriod = enuPeriodicity.eHistData_Min;
+                nPeriod = enuPeriodicity.enuPeriodMinutes;
                 nCompression = short.Parse(sNanexxTimeframe);
                 break;
         }
@@ -631,7 +631,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
             return false;
         }
 
-        if (requestSymbol.Type == enuSymbolType.Option && nPeriodicity == enuPeriodicity.eHistData_Day)
+        if (requestSymbol.Type == enuSymbolType.enuSymbolTypeOption && nPeriodicity == enuPeriodicity.enuPeriodDaily)
             modOTError.Log("{0} {1}-{2} Queing option data request...", requestSymbol.SymbolId,
                 dStartDate, dEndDate);
         else
@@ -644,7 +644,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
         {
             ContinuousContract continuousContract = (ContinuousContract)requestSymbol;
             DateTime dContinuousStartDate = dStartDate;
-            if (nPeriodicity == enuPeriodicity.eHistData_Min)
+            if (nPeriodicity == enuPeriodicity.enuPeriodMinutes)
             {
                 if (dContinuousStartDate < mHistorySettings.EarliestFuturesDateIntraday)
                 {
@@ -658,7 +658,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                     dContinuousStartDate = mHistorySettings.EarliestFuturesDateDaily;
                 }
             }
-            INSTradePeriodPC tpContinuousTP = moTradePeriodMgr.GetReference(requestSymbol.SymbolId, requestSymbol.Country, requestSymbol.Exchange, enuPeriodicity.eHistData_Day, 1, enuNSTimeZone.None, null);
+            INSTradePeriodPC tpContinuousTP = moTradePeriodMgr.GetReference(requestSymbol.SymbolId, requestSymbol.Country, requestSymbol.Exchange, enuPeriodicity.enuPeriodDaily, 1, enuNSTimeZone.enuTZSystem, null);
             // The contract window is padded 10 business days before the start and 45 after the end
             // so that rollovers on the edges are covered.
             List<FutureContractInfo> necContractSet = RTUtils.GetNecessaryContracts(modFuturesUtils.GetContinuousContractBase(requestSymbol.SymbolId), continuousContract.TradingMonths, continuousContract.ContractExpirationRule, continuousContract.ContractRolloverRule, continuousContract.ContractFirstNoticeRule, tpContinuousTP, CUtility.NextBusinessDate(dContinuousStartDate, -10), CUtility.NextBusinessDate(dEndDate, 45));
@@ -671,7 +671,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
             continuousContract.SetRequestInfo(nPeriodicity, nCompression, necContractSet, dStartDate, dEndDate);
 
             DateTime dBackAdjustedEnd;
-            if (nPeriodicity != enuPeriodicity.eHistData_Min)
+            if (nPeriodicity != enuPeriodicity.enuPeriodMinutes)
             {
                 // For non-minute data, dates before the earliest daily futures date plus 6 months
                 // are also requested on the continuous symbol itself. InternalUse is set before
@@ -695,11 +695,11 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 DateTime dContractEndDate = fciNext.ExpirationDate;
                 // Minute requests for contracts that are not yet expired are capped at one hour
                 // past now.
-                if (nPeriodicity == enuPeriodicity.eHistData_Min && dContractEndDate > DateTime.Now.AddHours(1))
+                if (nPeriodicity == enuPeriodicity.enuPeriodMinutes && dContractEndDate > DateTime.Now.AddHours(1))
                 {
                     dContractEndDate = DateTime.Now.AddHours(1);
                 }
-                if ((nPeriodicity == enuPeriodicity.eHistData_Min && dContractEndDate >= mHistorySettings.EarliestFuturesDateIntraday) || (nPeriodicity != enuPeriodicity.eHistData_Min && dContractEndDate >= mHistorySettings.EarliestFuturesDateDaily))
+                if ((nPeriodicity == enuPeriodicity.enuPeriodMinutes && dContractEndDate >= mHistorySettings.EarliestFuturesDateIntraday) || (nPeriodicity != enuPeriodicity.enuPeriodMinutes && dContractEndDate >= mHistorySettings.EarliestFuturesDateDaily))
                 {
                     string sListViewKey = Symbol.MakeKey(fciNext.Symbol, requestSymbol.Country, requestSymbol.Exchange, requestSymbol.Type);
                     string sVendorSymbol = moVendorUtils.VendorSymbol(RTNanexx.NANEXX_ID, RTNanexx.NANEXX_NAME, fciNext.Symbol, requestSymbol.Country, requestSymbol.Exchange, requestSymbol.Type);
@@ -712,9 +712,9 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                         sVendorSymbol = sVendorSymbol.Insert(sVendorSymbol.Length - 1, (fciNext.ContractDate.Year - 2000).ToString("00"));
                     }
                     mnLastSymbolHandle++;
-                    Symbol requestContractSymbol = new FutureContract(mnLastSymbolHandle, sListViewKey, fciNext.Symbol, sVendorSymbol, requestSymbol.Country, requestSymbol.Exchange, enuSymbolType.Futures, fciNext.Commodity, fciNext.ExpirationDate);
+                    Symbol requestContractSymbol = new FutureContract(mnLastSymbolHandle, sListViewKey, fciNext.Symbol, sVendorSymbol, requestSymbol.Country, requestSymbol.Exchange, enuSymbolType.enuSymbolTypeFuture, fciNext.Commodity, fciNext.ExpirationDate);
                     DateTime dContractStartDate = dStartDate;
-                    if (nPeriodicity == enuPeriodicity.eHistData_Min)
+                    if (nPeriodicity == enuPeriodicity.enuPeriodMinutes)
                     {
                         if (nContractIndex > 0)
                         {
@@ -766,7 +766,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 dtServerStartDate = moServerTimeZone.ConvertDateFrom(dStartDate, moLocalTimeZone, true);
                 // Non-minute requests use the local calendar date without time-zone conversion.
                 // The conversion result above is discarded.
-                if (nPeriodicity != enuPeriodicity.eHistData_Min)
+                if (nPeriodicity != enuPeriodicity.enuPeriodMinutes)
                 {
                     dtServerStartDate = dStartDate.Date;
                 }
@@ -780,7 +780,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
             if (dEndDate != DateTime.MinValue)
             {
                 dtServerEndDate = moServerTimeZone.ConvertDateFrom(dEndDate, moLocalTimeZone, true);
-                if (nPeriodicity != enuPeriodicity.eHistData_Min)
+                if (nPeriodicity != enuPeriodicity.enuPeriodMinutes)
                 {
                     dtServerEndDate = dEndDate.Date;
                 }

@@ -90,8 +90,8 @@ public partial class RTNanexx : IOTRealTimeV2
 
 		// Server times are handled in Eastern time with daylight saving; local times are converted
 		// through the local zone.
-		moServerTimeZone = moTradePeriodMgr.TimeZoneMgr.get_TimeZone(enuNSTimeZone.NSTIMEZONE_ESTDST);
-		moLocalTimeZone = moTradePeriodMgr.TimeZoneMgr.get_TimeZone(enuNSTimeZone.NSTIMEZONE_LOCAL);
+		moServerTimeZone = moTradePeriodMgr.TimeZoneMgr[enuNSTimeZone.enuTZEastern];
+		moLocalTimeZone = moTradePeriodMgr.TimeZoneMgr[enuNSTimeZone.enuTZSystem];
 	}
 
 	const string DATA_MANAGER_PROCESS = "NeXXStreamSlave";
@@ -129,11 +129,11 @@ public partial class RTNanexx : IOTRealTimeV2
 
 	private string msStreamAPIVersion = "N/A";
 	private string msConnectedToStreamServer = "N/A";
-	private enuErrorCode mnStreamLastError = enuErrorCode.OPERATION_SUCCESSFUL;
+	private enuErrorCode mnStreamLastError = enuErrorCode.enuSuccess;
 
 	private string msHistoryAPIVersion = "N/A";
 	private string msConnectedToHistoryServer = "N/A";
-	private enuErrorCode mnHistoryLastError = enuErrorCode.OPERATION_SUCCESSFUL;
+	private enuErrorCode mnHistoryLastError = enuErrorCode.enuSuccess;
 	private bool mbStreamServerConnected = false;
 	private bool mbStreamServerConnectFailed = false;
 	private bool mbStreamProgrammaticDisconnect = false;
@@ -677,7 +677,7 @@ public partial class RTNanexx : IOTRealTimeV2
 			mlistSymbolsLock.AcquireWriterLock();
 			try
 			{
-				sKey = Symbol.MakeKey(sSymbol, sCountry, sExchange, enuSymbolType.FUTURE_CONTRACT);
+				sKey = Symbol.MakeKey(sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeFuture);
 	
 				if(SymbolExists(sKey, false, ref oContinuousContractSymbol))
 				{
@@ -754,10 +754,10 @@ public partial class RTNanexx : IOTRealTimeV2
 		// all symbol kinds; the counter is only advanced under the symbols write lock.
 		mnLastSymbolHandle++;
 
-		oSymbol = new ContinuousContract(mnLastSymbolHandle, sKey, sSymbol, sVendorSymbol, sCountry, sExchange, enuSymbolType.FUTURE_CONTRACT, sTradingMonths, sContractExpirationRule, sContractRolloverRule, sContractFirstNoticeRule);
+		oSymbol = new ContinuousContract(mnLastSymbolHandle, sKey, sSymbol, sVendorSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeFuture, sTradingMonths, sContractExpirationRule, sContractRolloverRule, sContractFirstNoticeRule);
 
 		// get the futures contracts for the continuous contract active today
-		oTradePeriod = moTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, enuPeriodicity.ePeriodicityIntraday, 1, enuNSTimeZone.NSTIMEZONE_LOCAL, null);
+		oTradePeriod = moTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, null);
 		// Looks one year back and one year forward so the contract active today falls inside the
 		// window.
 		listContractsInfo = RTUtils.GetNecessaryContracts(sBase, sTradingMonths, sContractExpirationRule, sContractRolloverRule, sContractFirstNoticeRule, oTradePeriod, DateTime.Now.Date.AddDays(-365), DateTime.Now.AddDays(365));
@@ -771,7 +771,7 @@ public partial class RTNanexx : IOTRealTimeV2
 			}
 			else
 			{
-				string sLocalSymbol = Symbol.MakeKey(currContractInfo.Symbol, sCountry, sExchange, enuSymbolType.FUTURE_CONTRACT);
+				string sLocalSymbol = Symbol.MakeKey(currContractInfo.Symbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeFuture);
 				
 				// The current future may already be open on its own or through another continuous
 				// contract; it is reused and this continuous contract only subscribes to it.
@@ -781,10 +781,10 @@ public partial class RTNanexx : IOTRealTimeV2
 				}
 				else
 				{
-					sVendorSymbol = moVendorUtils.VendorSymbol(NANEXX_ID, NANEXX_NAME, currContractInfo.Symbol, sCountry, sExchange, enuSymbolType.FUTURE_CONTRACT);
+					sVendorSymbol = moVendorUtils.VendorSymbol(NANEXX_ID, NANEXX_NAME, currContractInfo.Symbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeFuture);
 
 					mnLastSymbolHandle++;
-					futureContract = new FutureContract(mnLastSymbolHandle, sLocalSymbol, currContractInfo.Symbol, sVendorSymbol, sCountry, sExchange, enuSymbolType.FUTURE_CONTRACT, sBase, currContractInfo.ExpirationDate);
+					futureContract = new FutureContract(mnLastSymbolHandle, sLocalSymbol, currContractInfo.Symbol, sVendorSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeFuture, sBase, currContractInfo.ExpirationDate);
 					
 					futureContract.AddSubscriber(oSymbol.ClientId, oSymbol);
 	
@@ -819,13 +819,13 @@ public partial class RTNanexx : IOTRealTimeV2
 			{
 				if(moTradePeriodMgr != null)
 				{
-					oTradePeriod = moTradePeriodMgr.GetReference(symbol.SymbolId, symbol.Country, symbol.Exchange, enuPeriodicity.ePeriodicityIntraday, 1, enuNSTimeZone.NSTIMEZONE_ESTDST, null);
+					oTradePeriod = moTradePeriodMgr.GetReference(symbol.SymbolId, symbol.Country, symbol.Exchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZEastern, null);
 					// Uses the second-to-last session, clamped to 0 so a period with a single
 					// session still yields a valid index. Example: 3 sessions gives index 1, 1
 					// session gives index 0.
 					nLastSession = (short) Math.Max(0, oTradePeriod.NumSessions - 2);
 					
-					dLocalSessionOpen = oTradePeriod.get_SessionOpen(DateTime.Now, nLastSession);
+					dLocalSessionOpen = oTradePeriod[DateTime.Now, nLastSession];
 					dLocalSessionClose = oTradePeriod.get_SessionClose(DateTime.Now, nLastSession);
 	
 					// Session times are only copied when open and close fall on the same weekday;
@@ -886,7 +886,7 @@ public partial class RTNanexx : IOTRealTimeV2
 			// futures also get 2, giving 7.
 			nInterest = 1 + (byte) 4;
 			
-			if(symbol.Type == enuSymbolType.FUTURE_CONTRACT)
+			if(symbol.Type == enuSymbolType.enuSymbolTypeFuture)
 			{
 				nInterest += (byte) 2;
 			}
@@ -1027,7 +1027,7 @@ public partial class RTNanexx : IOTRealTimeV2
 			{
 				nInterest |= (byte) 4;
 				
-				if(oSymbol.Type == enuSymbolType.FUTURE_CONTRACT || oSymbol.Type == (enuSymbolType) OMNIDATA_VENDOR_ID)
+				if(oSymbol.Type == enuSymbolType.enuSymbolTypeFuture || oSymbol.Type == (enuSymbolType) OMNIDATA_VENDOR_ID)
 				{
 					nInterest |= (byte) 2;
 				}

@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 using System.Runtime.CompilerServices;
 using ZenveLor;
 using VelnoMex;
-using dao;
+using DAO;
 
 
 
@@ -421,7 +421,7 @@ public class RTUtils
                 {
                     //Get contact symbol
                     dTemp = dDate;
-                    sContractSymbol = VelnoMex.modFuturesUtils.FutureSymbol(sCommodity, sTradingMonths, ref dTemp);
+                    sContractSymbol = VelnoMex.modFuturesUtils.FutureSymbol(sCommodity, sTradingMonths, dTemp);
 
                     if (sContractSymbol != sPrevContractSymbol)
                     {

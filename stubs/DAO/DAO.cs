@@ -15,7 +15,8 @@ using JetSqlite;
 namespace DAO
 {
     public enum RecordsetTypeEnum { dbOpenTable = 1, dbOpenDynaset = 2, dbOpenSnapshot = 4, dbOpenForwardOnly = 8 }
-    public enum RecordsetOptionEnum { dbReadOnly = 4, dbFailOnError = 128 }
+    public enum RecordsetOptionEnum { dbReadOnly = 4, dbFailOnError = 128, dbForwardOnly = 256 }
+    public enum LockTypeEnum { dbPessimistic = 2, dbOptimistic = 3 }
     public enum DataTypeEnum
     {
         dbBoolean = 1, dbByte = 2, dbInteger = 3, dbLong = 4, dbCurrency = 5, dbSingle = 6, dbDouble = 7, dbDate = 8,

@@ -18,7 +18,7 @@ namespace EliteBrokerServer
         [OperationContract] void Connect();
         [OperationContract] void Disconnect();
         [OperationContract] void ImAlive();
-        [OperationContract] CSWLiveResult Login(string sDalrizaID, string sPassword, string sClientVersion, string sProtocolVersion, string sOSVersion);
+        [OperationContract] CSWLiveResult Login(byte[] abDalrizaID, byte[] abPassword, string sClientVersion, string sProtocolVersion, string sOSVersion);
         [OperationContract] CCreateAccountResult CreateAccount(ISWLiveEliteAccount oAccount);
         [OperationContract] CSWLiveResult DeleteAccount(long lAccountID);
         [OperationContract] COrderTokenResult GetOrderToken();
@@ -56,9 +56,9 @@ namespace EliteBrokerServer
         }
         public void ImAlive() { }
 
-        public CSWLiveResult Login(string sDalrizaID, string sPassword, string sClientVersion, string sProtocolVersion, string sOSVersion)
+        public CSWLiveResult Login(byte[] abDalrizaID, byte[] abPassword, string sClientVersion, string sProtocolVersion, string sOSVersion)
         {
-            if (string.IsNullOrEmpty(sDalrizaID)) return new CSWLiveResult("Invalid login.");
+            if (abDalrizaID == null || abDalrizaID.Length == 0) return new CSWLiveResult("Invalid login.");
             bLoggedIn = true;
             Console.WriteLine("Login from client {0}, protocol {1}", sClientVersion, sProtocolVersion);
             return new CSWLiveResult();

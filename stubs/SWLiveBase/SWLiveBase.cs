@@ -99,7 +99,7 @@ namespace SWLiveBase
         [OperationContract] void Disconnect();
         [OperationContract] void ImAlive();
 
-        [OperationContract(AsyncPattern = true)] IAsyncResult BeginLogin(string sDalrizaID, string sPassword, string sClientVersion, string sProtocolVersion, string sOSVersion, AsyncCallback callback, object state);
+        [OperationContract(AsyncPattern = true)] IAsyncResult BeginLogin(byte[] abDalrizaID, byte[] abPassword, string sClientVersion, string sProtocolVersion, string sOSVersion, AsyncCallback callback, object state);
         CSWLiveResult EndLogin(IAsyncResult result);
 
         [OperationContract(AsyncPattern = true)] IAsyncResult BeginCreateAccount(ISWLiveEliteAccount oAccount, AsyncCallback callback, object state);

@@ -80,7 +80,8 @@ Public Class TELDARELTests
 
     ''' <summary>
     ''' As 092's frmAddGroupForSymbol builds a group: connect (through the gateway), the data columns
-    ''' to rank by, the group, disconnect. The three biggest by market cap of MSFT's sector.
+    ''' to rank by, the group: the three biggest by market cap of MSFT's sector. The API is dropped
+    ''' without Disconnect, whose two Closes of the duplex channel Mono lets run out a minute each.
     ''' </summary>
     <Fact>
     Public Sub BuildGroupReturnsTheGroupOfTheSymbolsSector()
@@ -95,7 +96,6 @@ Public Class TELDARELTests
             Assert.Equal(New String() {"NVDA", "ORCL", "AMD"}, aoGroup.Select(Function(o) o.Symbol).ToArray())
             Assert.Equal(2200.0, aoGroup(0).Fields.Single().Value)
         Finally
-            oAPI.Disconnect()
             oAPI.Dispose()
         End Try
     End Sub

@@ -689,9 +689,8 @@ namespace TELDAREL.AnalyticsServer
                     // this API.
                     oContext = new InstanceContext(this);
                     String sBinding = String.Format(@"net.tcp://{0}/Analytics/tcp", server);
-                    // No endpoint configuration ships, so the binding is given here. Mono's duplex
-                    // client never completes a Close; CloseProxy aborts it after CloseTimeout.
-                    moProxy = new AnalyticsServerChannel(oContext, new NetTcpBinding(SecurityMode.None) { CloseTimeout = TimeSpan.FromSeconds(2) }, new EndpointAddress(sBinding));
+                    // No endpoint configuration ships, so the binding is given here.
+                    moProxy = new AnalyticsServerChannel(oContext, new NetTcpBinding(SecurityMode.None), new EndpointAddress(sBinding));
 
                     modOTError.Log("Connect to {0} succeeded.", server);
                     m_connectedServer = server;

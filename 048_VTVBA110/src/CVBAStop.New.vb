@@ -1,0 +1,22 @@
+Imports System.IO
+
+Partial Class CVBAStop
+
+    ''' <summary>
+    ''' The wrapper of a stop script, with no lines or parameters until the
+    ''' script's init gives them: it registers for compile notifications, then binds the script's
+    ''' procedures (module "_mod" plus the file name), as CVBAFilter does.
+    ''' </summary>
+    Public Sub New(ByVal sPath As String)
+        mnNumObjects += 1
+        msCompileKey = "CVBAStop_" & mnNumObjects.ToString
+        msPath = sPath
+        Dim sName As String = Path.GetFileNameWithoutExtension(sPath)
+        InitializeDescription(0, sName, sName, sName)
+        ResetLines()
+        ResetParameters()
+        goIDE.AddCompileNotification(Me)
+        GetDelegate()
+    End Sub
+
+End Class

@@ -1,0 +1,65 @@
+Imports System.Windows.Forms
+Imports Xunit
+Imports ZenveLor
+Imports SyvaNo
+Imports VTBrokerageUI110
+Imports C1.Win.C1TrueDBGrid
+
+''' <summary>The Portfolio window as the paper broker fills it: its accounts, then its open positions.</summary>
+Public Class PortfolioWindowTests
+
+    Private Shared Function MadeAccount(ByVal sName As String, ByVal dCash As Double) As IAccount
+        Dim oAccount As IAccount = New CAccount
+        oAccount.AccountName = sName
+        oAccount.AccountNumber = ""
+        oAccount.OpeningBalance = dCash
+        oAccount.CurrentCash = dCash
+        oAccount.CurrentEquity = dCash
+        oAccount.TaxType = IAccount.enuTaxType.enuPaper
+        oAccount.AddTransaction(#1/2/2025#, IAccount.enuTransactionType.enuDeposit, dCash, "opening")
+        Return oAccount
+    End Function
+
+    Private Shared Function Grid(ByVal oForm As Form, ByVal sName As String) As C1TrueDBGrid
+        Return CType(oForm.Controls.Find(sName, True)(0), C1TrueDBGrid)
+    End Function
+
+    <Fact>
+    Public Sub PortfolioShowsTheAccountsAndTheChosenAccountsPositions()
+        NewBrokerageDB()
+        Dim colAccounts As IAccountCollection = New CAccountCollection
+        colAccounts.AddAccount("Growth", MadeAccount("Growth", 25000))
+        colAccounts.AddAccount("Income", MadeAccount("Income", 10000))
+        colAccounts.SetDefaultAccount("Income")
+        Dim colPositions As IPositionCollection = New CPositionCollection
+        Dim oManager As IPositionManager = MadePositions.Manager("Growth", "MSFT")
+        MadePositions.AddStock(oManager, 100, 410.5)
+        colPositions.AddPosition(oManager)
+        oManager = MadePositions.Manager("Income", "T")
+        MadePositions.AddStock(oManager, 300, 17.25)
+        colPositions.AddPosition(oManager)
+
+        Dim oBroker As IBrokerClient = MadeObject(Of IBrokerClient).Make("Broker", "Paper", "PaperBased", True)
+        Dim oForm As New frmBrokerManager
+        oForm.Initialize(True, False, False, False, oBroker, MadeObject(Of ITradePlanManager).Make(), MadeObject(Of IOTUtility).Make(), 0)
+        oForm.AccountsAdded(colAccounts)
+        oForm.OpenPositionsAdded(colPositions)
+        oForm.Show()
+        Application.DoEvents()
+
+        Dim oCombo As ComboBox = CType(oForm.Controls.Find("cmbAccount", True)(0), ComboBox)
+        Assert.Equal({"Growth", "Income"}, oCombo.Items.Cast(Of String).ToArray())
+        Assert.Equal("Income", oCombo.SelectedItem)
+        Dim oPositions As C1TrueDBGrid = Grid(oForm, "tdbOpenPositions")
+        Assert.Equal(1, oPositions.RowCount)
+        Assert.Equal("T", oPositions.Columns("Symbol").CellValue(0))
+        Assert.Equal(300.0F, CSng(oPositions.Columns("Quantity").CellValue(0)))
+
+        oCombo.SelectedItem = "Growth"
+        Application.DoEvents()
+        Assert.Equal("MSFT", oPositions.Columns("Symbol").CellValue(0))
+        Assert.Equal("", ErrorLog())
+        oForm.Shutdown()
+    End Sub
+
+End Class

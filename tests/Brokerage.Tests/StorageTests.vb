@@ -1,0 +1,99 @@
+Imports Xunit
+Imports ZenveLor
+Imports SyvaNo
+
+''' <summary>Accounts, positions and orders stored in the brokerage database and read back.</summary>
+Public Class StorageTests
+
+    <Fact>
+    Public Sub AccountIsStoredAndReadBack()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oAccount As IAccount = New CAccount
+        oAccount.AccountName = "Growth"
+        oAccount.AccountNumber = "G-1"
+        oAccount.TaxType = IAccount.enuTaxType.enuTaxDeferred
+        oAccount.OpeningBalance = 25000
+        oAccount.CurrentCash = 24000
+        oAccount.Commissions.CommissionStocks = 4.95
+        oAccount.AddTransaction(#1/2/2025#, IAccount.enuTransactionType.enuDeposit, 25000, "opening")
+        oAccount.AddTransaction(#2/3/2025#, IAccount.enuTransactionType.enuWithdrawal, 1000, "rent")
+
+        Dim oStore As New CAccountDatabase("Paper", oDB)
+        oStore.Add(oAccount)
+        Dim colAccounts As IAccountCollection = New CAccountCollection
+        Call New CAccountDatabase("Paper", oDB).Load(colAccounts)
+        Dim colOther As IAccountCollection = New CAccountCollection
+        Call New CAccountDatabase("GXTrader", oDB).Load(colOther)
+
+        Assert.Equal("", ErrorLog())
+        Assert.Equal(0, colOther.NumAccounts)
+        Dim oRead As IAccount = colAccounts("Growth")
+        Assert.Equal("G-1", oRead.AccountNumber)
+        Assert.Equal(IAccount.enuTaxType.enuTaxDeferred, oRead.TaxType)
+        Assert.Equal(24000.0, oRead.CurrentCash)
+        Assert.Equal(4.95, oRead.Commissions.CommissionStocks)
+        Assert.Equal(2, oRead.NumTransactions)
+        Assert.Equal(IAccount.enuTransactionType.enuWithdrawal, oRead.Transaction(1).nTransType)
+        Assert.Equal("rent", oRead.Transaction(1).sMemo)
+        Assert.Equal(0, oRead.CompareTo(oAccount))
+    End Sub
+
+    <Fact>
+    Public Sub PositionIsStoredAndReadBack()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oManager As IPositionManager = MadePositions.Manager("Growth", "MSFT")
+        MadePositions.AddStock(oManager, 100, 410.5)
+
+        Call New CPositionDatabase("Paper", oDB).Insert(oManager, False)
+        Dim colPositions As IPositionCollection = New CPositionCollection
+        Call New CPositionDatabase("Paper", oDB).LoadOpenPositions(colPositions)
+
+        Assert.Equal("", ErrorLog())
+        Dim oRead As IPositionManager = colPositions.Position("Growth", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
+        Assert.Equal(1, oRead.NumPositions)
+        Dim oPosition As IPosition = oRead.Positions(0)
+        Assert.Equal(100.0F, oPosition.AggregateQuantity)
+        Assert.Equal(1, oPosition.NumTransactions)
+        Assert.Equal(410.5, oPosition.Transaction(0).dPrice)
+        Assert.Equal(oManager.ID, oPosition.ManagerID)
+    End Sub
+
+    <Fact>
+    Public Sub OrderIsStoredAndReadBack()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oOrder As IOrder = New COrder
+        oOrder.AccountName = "Growth"
+        oOrder.OrderNumber = "P-17"
+        oOrder.Symbol = "MSFT"
+        oOrder.Country = "US"
+        oOrder.Exchange = "NASDAQ"
+        oOrder.SymbolType = enuSymbolType.enuSymbolTypeStock
+        oOrder.OrderAction = IOrder.enuOrderAction.enuBuy
+        oOrder.OrderType = IOrder.enuOrderType.enuLimit
+        oOrder.LimitPrice = 400.25
+        oOrder.Quantity = 50
+        oOrder.OrderDate = #3/4/2025 10:15#
+        Dim oLeg As IMultiLeg = New CMultiLeg
+        oLeg.Symbol = "MSFT"
+        oLeg.SymbolType = enuSymbolType.enuSymbolTypeStock
+        oLeg.Quantity = 50
+        oOrder.MultiLegs.Add(oLeg)
+
+        Call New COrderDatabase("Paper", oDB).Insert(oOrder, False)
+        Dim colOrders As IOrderCollection = New COrderCollection
+        Call New COrderDatabase("Paper", oDB).LoadOpenOrders(colOrders)
+        Dim colHistory As IOrderCollection = New COrderCollection
+        Call New COrderDatabase("Paper", oDB).LoadHistOrders(colHistory)
+
+        Assert.Equal("", ErrorLog())
+        Assert.Equal(0, colHistory.NumOrders)
+        Dim oRead As IOrder = colOrders.Order("P-17")
+        Assert.Equal(IOrder.enuOrderType.enuLimit, oRead.OrderType)
+        Assert.Equal(400.25, oRead.LimitPrice)
+        Assert.Equal(50.0F, oRead.Quantity)
+        Assert.Equal(#3/4/2025 10:15#, oRead.OrderDate)
+        Assert.Equal("MSFT", oRead.MultiLegs(0).Symbol)
+        Assert.Equal(0, oRead.CompareTo(oOrder))
+    End Sub
+
+End Class
