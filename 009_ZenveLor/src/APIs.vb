@@ -577,6 +577,8 @@ Public Interface INSDP
     ReadOnly Property ArrDate() As Date()
     ReadOnly Property NumRec() As Integer
     ReadOnly Property Symbol() As String
+    ReadOnly Property TickSize() As Double
+    ReadOnly Property Open(ByVal nRec As Integer) As Single
     ReadOnly Property Country() As String
     ReadOnly Property Exchange() As String
     ReadOnly Property SymbolType() As enuSymbolType

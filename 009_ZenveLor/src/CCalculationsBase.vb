@@ -42,6 +42,15 @@ Public MustInherit Class CCalculationsBase
     Public Const CALCULATION As Short = 2
     Public Const ISCALCULATED As Short = 1
 
+    ''' <summary>
+    ''' The two arrays of a zigzag (pivot point) calculation: the high turning points, then the low
+    ''' ones (090 CCalc_DPZigZags; 084 CDP reads the pivot before a date from them).
+    ''' </summary>
+    Public Enum ePoints
+        HighTurningPoint = 0
+        LowTurningPoint = 1
+    End Enum
+
 #End Region
 
 #Region "Public properties and functions"

@@ -116,9 +116,9 @@ Public MustInherit Class CNSDPBase
     Public MustOverride ReadOnly Property SymbolType() As enuSymbolType Implements INSDP.SymbolType
     Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity Implements INSDP.Periodicity
     Public MustOverride ReadOnly Property Compression() As Short Implements INSDP.Compression
-    Public MustOverride ReadOnly Property TickSize() As Double
+    Public MustOverride ReadOnly Property TickSize() As Double Implements INSDP.TickSize
     Public MustOverride ReadOnly Property NumRec() As Integer Implements INSDP.NumRec
-    Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single
+    Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single Implements INSDP.Open
     Public MustOverride Property ProfitData() As IProfitData
 
     ''' <summary>

@@ -1542,7 +1542,7 @@ Public MustInherit Class CPlottableBase
         End Set
     End Property
 
-    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
+    Public ReadOnly Property ParameterName(ByVal nIndex As Integer) As String Implements IZalviRo.ParameterName
         Get
             Dim sCatch As String = String.Empty
             Try

@@ -20,6 +20,7 @@ Public Interface IZalviRo
     ''' Integer nIndex.
     ''' </summary>
     Property NumParameters() As Integer
+    ReadOnly Property ParameterName(ByVal nIndex As Integer) As String
     ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
     Property ParameterValue(ByVal nIndex As Integer) As Single
     Property ParameterValueString(ByVal nIndex As Integer) As String

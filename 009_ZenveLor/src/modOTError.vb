@@ -391,6 +391,14 @@ Imports System.Collections.Generic
         LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, nError, sErrorDescription, sStack, bTopRoutine, bSilent)
     End Sub
     
+    ''' <summary>
+    ''' The exception alone, as the handlers of some dialogs call it: logged and reported as in a
+    ''' top routine, and the call returns.
+    ''' </summary>
+    Public Sub LogError(ByVal oException As Exception)
+        LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, Err.Number, oException.Message, oException.StackTrace, True, mbSilentReport)
+    End Sub
+
     Public Sub LogHeader(ByVal sHeader As String)
 
         Dim oInfo As FileVersionInfo

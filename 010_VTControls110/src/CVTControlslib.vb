@@ -14,6 +14,16 @@ Imports VelnoMex
 Public Class CVTControlsLib
 
     ''' <summary>
+    ''' Gives every style its textured square, which InitializeTexture then lays out; the controls
+    ''' draw from them.
+    ''' </summary>
+    Public Sub New()
+        For i As Integer = 0 To IVTControls.enuTextureID.nMaxTexture
+            If gaoTexture(i) Is Nothing Then gaoTexture(i) = New CTexturedSquare
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The index runs from 0 to nMaxTexture. A slot holds Nothing until a CTexturedSquare is stored
     ''' in it.
     ''' </summary>

@@ -199,7 +199,7 @@ End Class
 Public Class COTWeb
   Implements IDisposable
 
-  Private moOTWeb As VTWeb110.CWebComm
+  Private moOTWeb As New VTWeb110.CWebComm
 
   Public Sub Dispose() Implements IDisposable.Dispose
     Const sPROC As String = "Dispose"

@@ -596,6 +596,33 @@ Public Class CSWLiveEliteBrokerAPI
 
 #Region "   PUBLIC MEMBERS"
     ''' <summary>
+    ''' An API for oClient: its notifications go to oClient's members through OperationInvoke, and
+    ''' a server call waits at most nTimeoutSeconds for its answer.
+    ''' </summary>
+    Public Sub New(ByVal oClient As ISWLiveEliteBrokerAPIClient, Optional ByVal nTimeoutSeconds As Integer = 60)
+        moClient = oClient
+        moTimeout = TimeSpan.FromSeconds(nTimeoutSeconds)
+        moEventTerminate = New System.Threading.ManualResetEvent(False)
+        moConnectionLock = New VelnoMex.CNSLock("SignalWatch Live", "Elite broker connection", System.Threading.Timeout.Infinite)
+        SWLIVE_PROTOCOL_VERSION = New Version(1, 0)
+
+        mdelConnected = AddressOf oClient.Connected
+        mdelDisconnected = AddressOf oClient.Disconnected
+        mdelError = AddressOf oClient.Status
+        mdelStatus = AddressOf oClient.Status
+        mdelAccountUpdated = AddressOf oClient.AccountUpdated
+        mdelAccountRemoved = AddressOf oClient.AccountRemoved
+        mdelPositionUpdated = AddressOf oClient.PositionUpdated
+        mdelPositonRemoved = AddressOf oClient.PositionRemoved
+        mdelOrderUpdated = AddressOf oClient.OrderUpdated
+        mdelAccountsProgress = AddressOf oClient.AccountsProgress
+        mdelOpenPositionsProgress = AddressOf oClient.OpenPositionsProgress
+        mdelHistPositionsProgress = AddressOf oClient.HistPositionsProgress
+        mdelOpenOrdersProgress = AddressOf oClient.OpenOrdersProgress
+        mdelHistOrdersProgress = AddressOf oClient.HistOrdersProgress
+    End Sub
+
+    ''' <summary>
     ''' Dispose of the class.
     ''' </summary>
     ''' <remarks>used to insure that shared resources are cleaned properly</remarks>

@@ -16,7 +16,7 @@ Imports VTReportingEngine110
 	''' <summary>
 	''' Holds slots 0 to 5, one per strength value; Reset walks exactly this range.
 	''' </summary>
-	Private matPatternInfo() As TypePatternInfo
+	Private matPatternInfo(5) As TypePatternInfo
 #End Region
 
 	''' <summary>

@@ -41,7 +41,7 @@ Public Class CPatternSettings
        Friend colStrength As SortedList
 
        ' Used by Bank Mode
-       Public colSubPatterns As SortedList(Of String, CSubPatternSettings)
+       Public colSubPatterns As New SortedList(Of String, CSubPatternSettings)(System.StringComparer.CurrentCultureIgnoreCase)
 
        ''' <summary>
        ''' Compares this object to the match type object by the

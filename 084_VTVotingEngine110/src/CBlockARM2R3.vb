@@ -29,6 +29,12 @@ Implements IDisposable, ISerializable
   Private mnTolerance As Integer
 
   ''' <summary>
+  ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+  ''' </summary>
+  Public Sub New()
+  End Sub
+
+  ''' <summary>
   ''' Deserialization restores only the settings date and then overwrites it with Now. mbDirty is
   ''' set, so the next SaveSettings stamps the date again.
   ''' </summary>

@@ -64,6 +64,12 @@ Imports System.Windows.Forms
 
 #Region " ISerializable Implementation "
    ''' <summary>
+   ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+   ''' </summary>
+   Public Sub New()
+   End Sub
+
+   ''' <summary>
    ''' The settings travel as one CIni, so serialization writes the same keys as a save to disk. A
    ''' copy made this way is marked dirty and stamped with the current time, so its next save writes
    ''' a fresh settings date.
@@ -779,7 +785,7 @@ Imports System.Windows.Forms
 
             ' This sets nStartCalcRec and nNumRecCalc. The optimization step later relies on
             ' nNumRecCalc staying 0 when this branch did not run.
-            Call CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, nStartCalcRec, nNumRecCalc)
+            Call CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, nStartCalcRec, nNumRecCalc, Nothing, Nothing)
 
             For nIndex = 0 To nNumData - 1
                If aData(nIndex).bCalcStats Then
@@ -875,7 +881,7 @@ Imports System.Windows.Forms
          If bOptimize Or bOptimizeAdvisor Or Not (oResult.LoadFloat(oDP.Periodicity, oDP.Compression, tSettings.dBTEndDate, "OptAdvisor" & modUtility.TIIf(tSettings.nDynamicConfirmId <> 0, tSettings.nDynamicConfirmId.ToString, ""), mfMinOptAdvisor)) Then
             ' nNumRecCalc is still 0 when the statistics branch did not run, so the intervals are
             ' fetched here.
-            If nNumRecCalc = 0 Then Call CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, nStartCalcRec, nNumRecCalc)
+            If nNumRecCalc = 0 Then Call CStrategyBlockUtils.GetOptimizationIntervals(oDP, tSettings, nStartCalcRec, nNumRecCalc, Nothing, Nothing)
 
             If nNumRecCalc > 0 Then
                bAdvisorOptimized = Me.OptimizeAdvisor(oDP, oSymbol, anSig, anScore, abAdvRatings, nStartCalcRec, nNumRecCalc, mfMinOptAdvisor)
@@ -985,7 +991,7 @@ ErrorHandler:
       If oSignals.HasVote Then
          If oSignals.VotedPassed Then
             nNumSig = oSignals.VotedSignalsRange(oPeriod.Periodicity, oPeriod.Compression, _
-                                                 nStartRec, nNumRec, anSig)
+                                                 nStartRec, nNumRec, anSig, Nothing, Nothing)
 
             If nNumSig > 0 Then
 

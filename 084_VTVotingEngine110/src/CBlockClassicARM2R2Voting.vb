@@ -22,6 +22,13 @@ Imports OleDb
 
 
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moVote = New CBlockVoting
+    End Sub
+
+    ''' <summary>
     ''' Deserialization constructor. The keys read here must match the keys written in
     ''' GetObjectData.
     ''' </summary>

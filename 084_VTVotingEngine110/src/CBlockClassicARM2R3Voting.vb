@@ -22,6 +22,15 @@ Imports OleDb
     Private moARM2R3 As CStrategyBlockBase
 
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moVote = New CBlockVoting
+        moARM2R3 = New CBlockARM2R3
+        SynchronizeVoteProperties()
+    End Sub
+
+    ''' <summary>
     ''' Deserialization constructor. It restores both children under the same keys that
     ''' GetObjectData writes. It then reapplies the tolerance copy and the vote method, so a
     ''' restored block keeps the same invariants as a loaded one. There is no handler here, so a

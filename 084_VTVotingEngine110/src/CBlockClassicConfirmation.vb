@@ -23,6 +23,14 @@ Public Class CBlockClassicConfirmation
 
 #Region " Serialization "
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moSystems = New CBlockSystemTesting
+        moConfirmation = New CBlockConfirmation
+    End Sub
+
+    ''' <summary>
     ''' Only the two children are restored. mbHigherTimeframesEnteringBlock is not written by
     ''' GetObjectData, so it comes back as False.
     ''' </summary>

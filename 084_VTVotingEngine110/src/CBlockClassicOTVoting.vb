@@ -14,6 +14,15 @@ Imports VelnoMex
 #Region "ISerialize"
 
   ''' <summary>
+  ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+  ''' </summary>
+  Public Sub New()
+    moVote = New CBlockVoting
+    moAdvisorFilter = New CBlockAdvisorFiltering
+    SynchronizeVoteProperties()
+  End Sub
+
+  ''' <summary>
   ''' Reads the children back under the same keys GetObjectData writes, so those key strings must
   ''' stay in step. The sync afterwards makes the restored filter use the vote child's method and
   ''' tolerance.

@@ -27,6 +27,14 @@ Imports VelnoMex
   Private mnHigherTimeframesMethod As enuHigherTimeframesMethod
   Private mnSignalsTimeframe As Integer
 
+  ''' <summary>
+  ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+  ''' </summary>
+  Public Sub New()
+    moVote = New CBlockVoting
+    moVote.VoteMethod = CBlockVoting.enuVoteMethod.enuAny
+  End Sub
+
   Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
 
     Dim oIni As CIni

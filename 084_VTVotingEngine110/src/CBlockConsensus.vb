@@ -123,6 +123,13 @@ Partial Public Class CBlockConsensus
     Private mcolScoreLastDate As Dictionary(Of String, Date)
 
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        mcolInputs = New Collection
+    End Sub
+
+    ''' <summary>
     ''' Deserialization constructor. The restored block is marked dirty and stamped with the current
     ''' time, so it counts as changed until saved.
     ''' </summary>

@@ -142,6 +142,12 @@ Partial Public Class CBlockFilter
 
 #Region "Serialization"
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
     ''' Rebuilds a block from a serialized copy: the three tables, their relations, and the
     ''' settings. ApplySettings gets an empty strategy name here, so LoadFilterConditions writes
     ''' no script files and creates no script objects.
@@ -3832,6 +3838,55 @@ ErrTrap:
         Finally
             If Not Err.Number = 0 Then Log("GetFullScriptPlot: label is " & CStr(nLabel) & ", script is " & sScript & " and parserd code is " & sDimScript)
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The parameters of one filter from its parameter rows, sorted by name: the 2006 layout
+    ''' (ParameterName, DefaultValue, ...), or with bOldTable the 2005 one (Parameter, Value).
+    ''' </summary>
+    Friend Shared Function LoadParamsNameWithDefaultValues(ByVal oRow() As DataRow, ByVal bOldTable As Boolean) As FilterParameters()
+        If oRow Is Nothing Then Return Nothing
+        Dim atParams(oRow.Length - 1) As FilterParameters
+        Dim sNameCol As String = IIf(bOldTable, "Parameter", "ParameterName")
+        Dim sDefaultCol As String = IIf(bOldTable, "Value", "DefaultValue")
+        Array.Sort(oRow, New ParameterComparator)
+        For nIndex As Integer = 0 To oRow.Length - 1
+            With oRow(nIndex)
+                atParams(nIndex).sFilterName = CStr(.Item("Name"))
+                atParams(nIndex).sName = CStr(.Item(sNameCol))
+                If .Table.Columns.Contains(sDefaultCol) Then atParams(nIndex).fDefault = CSng(.Item(sDefaultCol))
+                If .Table.Columns.Contains("MinValue") Then atParams(nIndex).fMin = CSng(.Item("MinValue"))
+                If .Table.Columns.Contains("MaxValue") Then atParams(nIndex).fMax = CSng(.Item("MaxValue"))
+                If .Table.Columns.Contains("Increment") Then atParams(nIndex).fIncrement = CSng(.Item("Increment"))
+                If .Table.Columns.Contains("Optimize") Then atParams(nIndex).bOptimize = CBool(.Item("Optimize"))
+            End With
+        Next
+        Return atParams
+    End Function
+
+    ''' <summary>Parameters from parallel name and default arrays, optimized or not.</summary>
+    Friend Shared Function LoadParamsNameWithDefaultValuesEx(ByVal nNumParams As Integer, ByVal asNames() As String, ByVal afDefaultValues() As Single, ByVal bOptimize As Boolean) As FilterParameters()
+        Dim atParams(nNumParams - 1) As FilterParameters
+        For nIndex As Integer = 0 To nNumParams - 1
+            atParams(nIndex).sName = asNames(nIndex)
+            atParams(nIndex).fDefault = afDefaultValues(nIndex)
+            atParams(nIndex).bOptimize = bOptimize
+        Next
+        Return atParams
+    End Function
+
+    ''' <summary>The parameters an indicator class declares, with their ranges, for filter sFilterName.</summary>
+    Private Shared Function LoadParamStructFromIndiClass(ByVal oIndicator As CIndicatorBase, ByVal sFilterName As String) As FilterParameters()
+        Dim atParams(oIndicator.NumParameters - 1) As FilterParameters
+        For nIndex As Integer = 0 To oIndicator.NumParameters - 1
+            atParams(nIndex).sFilterName = sFilterName
+            atParams(nIndex).sName = oIndicator.ParameterName(nIndex)
+            atParams(nIndex).fDefault = oIndicator.ParameterValue(nIndex)
+            atParams(nIndex).fMin = oIndicator.ParameterMinValue(nIndex)
+            atParams(nIndex).fMax = oIndicator.ParameterMaxValue(nIndex)
+            atParams(nIndex).fIncrement = oIndicator.ParameterIncrementValue(nIndex)
+        Next
+        Return atParams
     End Function
 
     Friend Shared Function LoadParamsNameWithDefaultValues(ByVal oRow() As DataRow) As FilterParameters()

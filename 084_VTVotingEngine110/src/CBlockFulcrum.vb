@@ -44,6 +44,16 @@ Partial Public Class CBlockFulcrum
   'Note to Developer:  If you add a local member to the class, go to the serialization region
   'and add code to save/load your data.
 
+  ''' <summary>
+  ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+  ''' </summary>
+  Public Sub New()
+    moVote = New CBlockVoting
+    moTradePlanBlock = New CBlockTradePlans
+    moFulcrumMgr = goFulcrumManager
+    moTradePlanMgr = goTradePlanManager
+  End Sub
+
   Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
     ' The lines below use moTradePlanBlock and moFulcrumMgr, which nothing in this constructor
     ' sets, so Me.New must run first.
@@ -671,7 +681,7 @@ Partial Public Class CBlockFulcrum
       oOTDP = DirectCast(oDP, ZenveLor.COTDPBase)
       ' Option data is loaded only once per provider, on the first option-target run.
       If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oOTDP.OptionData Is Nothing Then
-        oOTDP.OptionData = VelnoMex.modUtilityMain.goGlobals.goOptionsDataManager.LoadOptionable(oOTDP.Symbol, oOTDP.Country, oOTDP.Exchange, ZenveLor.enuSymbolType.enuSymbolTypeOption)
+        oOTDP.OptionData = VelnoMex.modUtilityMain.goOptionsDataManager.LoadOptionable(oOTDP.Symbol, oOTDP.Country, oOTDP.Exchange, ZenveLor.enuSymbolType.enuSymbolTypeOption)
       End If
 
       If moTemplate.Target = ZenveLor.ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso Not oDP.SupportsOptions Then

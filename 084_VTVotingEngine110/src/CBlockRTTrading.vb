@@ -91,6 +91,12 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
 #End Region
 
   ''' <summary>
+  ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+  ''' </summary>
+  Public Sub New()
+  End Sub
+
+  ''' <summary>
   ''' All state is carried as one CIni stored under "oIni". A deserialized block is marked dirty
   ''' and dated now.
   ''' </summary>

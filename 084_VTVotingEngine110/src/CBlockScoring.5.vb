@@ -110,7 +110,7 @@ Partial Public Class CBlockScoring
             oProbeS.Rec = oProbe.Rec
         End If
 
-        modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afFinalLongScore, Nothing, , , mcolTimeframes, oProbeL, oProbeS)
+        modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afFinalLongScore, Nothing, modAITypes.enuAIType.enuNeuralNetwork, False, mcolTimeframes, oProbeL, oProbeS)
 
         ' One uploaded input matrix feeds both networks, so both flags depend on that single
         ' matrix.
@@ -293,7 +293,7 @@ Partial Public Class CBlockScoring
         End If
 
         ' If no inputs could be uploaded, neither side saves anything.
-        If Not modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afFinalLongScore, Nothing, , , mcolTimeframes, Nothing, Nothing) Then Exit Sub
+        If Not modAIUtils.UploadData(mcolInputs, oDP, nStartRec, nNumRec, msVBARootName & "Input", afFinalLongScore, Nothing, modAITypes.enuAIType.enuNeuralNetwork, False, mcolTimeframes, Nothing, Nothing) Then Exit Sub
 
         If Me.moLongNN.TrainFor <> VTNeuralNetworkSolver110.CNeuralNetwork.enuTrainFor.enuShort Then
             Dim afLongScoreActual() As Single = Nothing

@@ -23,6 +23,12 @@ Imports ZenveLor
 
 #Region "New Serialization"
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
     ''' Settings are restored through the same CIni path used for the strategy store. The copy is
     ''' then marked dirty and dated now, so the next save persists it.
     ''' </summary>

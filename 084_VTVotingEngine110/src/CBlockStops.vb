@@ -36,6 +36,13 @@ Partial Public Class CBlockStops
 
 
     'This is HACKY for passing along information
+    ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moVote = New CBlockVoting
+    End Sub
+
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
 
         ' Default construction runs first. The deserialized values below then overwrite what it

@@ -54,6 +54,12 @@ Imports System.Security.Permissions
 #Region " Deserialization Routine "
     'This routine loads a serialized version of the object.  It can be used to
     'clone an existing instance of an object.
+    ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
         MyClass.New()
 
@@ -689,7 +695,7 @@ Imports System.Security.Permissions
                     ' and the pass and forced flags.
                     tSignals = Nothing
                     tSignals.bSysTrack = True
-                    tSignals.nNumSignals = oS.TrackSignals(nPeriodicity, nCompression, nTrack, tSignals.sName, tSignals.bPassed, tSignals.bForced)
+                    tSignals.nNumSignals = oS.TrackSignals(nPeriodicity, nCompression, nTrack, tSignals.sName, tSignals.bPassed, tSignals.bForced, Nothing, Nothing, Nothing, Nothing, Nothing)
                     If tSignals.nNumSignals > 0 Then
                         oS.TrackStatistics(nPeriodicity, nCompression, nTrack, tSettings.dBTEndDate, tSysStats)
 

@@ -59,6 +59,13 @@ Imports ZenveLor.modMain
     Private mbHasSystemsEnabled As Boolean
 
     'CONSTRUCTION
+    ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moIndicators = New VTIndi110.CIndicatorLib
+    End Sub
+
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
         Me.New()
 

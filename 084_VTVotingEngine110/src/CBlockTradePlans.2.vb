@@ -359,7 +359,7 @@ Partial Public Class CBlockTradePlans
             If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions AndAlso oMyOTDP.OptionData Is Nothing Then
                 ' Option data is loaded only when it is missing, so repeated runs on the same data
                 ' reuse it.
-                oMyOTDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oMyOTDP.Symbol, oMyOTDP.Country, oMyOTDP.Exchange, enuSymbolType.enuSymbolTypeOption)
+                oMyOTDP.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oMyOTDP.Symbol, oMyOTDP.Country, oMyOTDP.Exchange, enuSymbolType.enuSymbolTypeOption)
             End If
 
             'If the template target is option chain but the option data could not be loaded, exit.

@@ -31,7 +31,7 @@ Partial Public Class CBlockTradePlans
             Dim oPosition As CTradePlanData
 
             Dim oChildSignals As CVotingSignalsBase
-            Dim oVoteLine As CVoteLineBase
+            Dim oVoteLine As CVotingSignals
             Dim nCount As Integer
             Dim oOrder As COrderStrategy
             Dim oOTDP As COTDPBase

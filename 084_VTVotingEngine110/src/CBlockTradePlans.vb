@@ -44,6 +44,14 @@ Partial Public Class CBlockTradePlans
     '*************************************************************************************************
     'Serialize Members...
     '*************************************************************************************************
+    ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        moVote = New CBlockVoting
+        moTradePlanMgr = goTradePlanManager
+    End Sub
+
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
         ' This runs before any deserialized value is read, so the values set below replace the
         ' defaults and are not overwritten by them.

@@ -45,6 +45,12 @@ Imports VTVBA110
 
 #Region " Serialization "
     ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
     ''' Runs when a serialized block is rebuilt. The settings date is stamped and the block marked
     ''' dirty, so the next SaveSettings treats it as changed.
     ''' </summary>

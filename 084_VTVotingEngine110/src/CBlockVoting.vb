@@ -62,6 +62,14 @@ Public Class CBlockVoting
     Private mnStopSigMask As Integer
 #End Region
 #Region " Serialization "
+    ''' <summary>
+    ''' A new block with its default settings (the strategy editor creates blocks so, by name).
+    ''' </summary>
+    Public Sub New()
+        IgnoreReinforcedSignals = False
+        ApplySettings(New CIni)
+    End Sub
+
     Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext)
         MyClass.New()
         Dim oIni As CIni
@@ -780,7 +788,7 @@ Public Class CBlockVoting
 
 
                 ' Check to make sure that the track is at the same compression (block indicators set namespacing temp compression)
-                nNumSig = oSignals.TrackSignals(oPeriod.Periodicity, oPeriod.Compression, nTrack, sSource, bTrackPass, False, nPeriodicity, nCompression, anSig, anRec, anTrackDataRec)
+                nNumSig = oSignals.TrackSignals(oPeriod.Periodicity, oPeriod.Compression, nTrack, sSource, bTrackPass, False, nPeriodicity, nCompression, anSig, anRec, Nothing)
                 ' Tracks at another periodicity or compression are skipped entirely and do not
                 ' count as sources.
                 If nPeriodicity = oPeriod.Periodicity And nCompression = oPeriod.Compression Then

@@ -1904,7 +1904,7 @@ Public Class CStrategyMain
                 oSignals.ConvertVoteLine(oOrigDP.Periodicity, oOrigDP.Compression, oLastBacktestDP, oOrigDP, tParams.oSymbol, tParams.tSettings.tCommissions, False, False, 0, 0)
 
                 ' First, looking for original signal(at/before actual bar) position
-                Dim nSigCount As Integer = oSignals.VotedSignals(oOrigDP.Periodicity, oOrigDP.Compression, alVSignals, anVSignalMap, , )
+                Dim nSigCount As Integer = oSignals.VotedSignals(oOrigDP.Periodicity, oOrigDP.Compression, alVSignals, anVSignalMap, Nothing, Nothing)
                 If nSigCount > 0 Then
                     ' Find previous ( at/before actual) signal
                     For lSignalCnt = nSigCount - 1 To 0 Step -1
@@ -2306,7 +2306,7 @@ Public Class CStrategyMain
         If oHighTF Is Nothing Then Exit Sub
 
         ' Get confirmed signals
-        nVSignals = oSignals.VotedSignals(nPeriodicity, nCompression, alVSignals, anVSignalMap, , )
+        nVSignals = oSignals.VotedSignals(nPeriodicity, nCompression, alVSignals, anVSignalMap, Nothing, Nothing)
 
         If nVSignals = 0 Then Exit Sub
 

@@ -358,7 +358,7 @@ Partial Public Class CStrategyManager
             MyIniFile = New CIni(sStrategyPath, "Ini") 'CIniFile 20090611, 20120602
             ' This first read only decides whether GetStrategiesInfo runs. Its flags are
             ' overwritten by the second read.
-            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized)
+            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized, Nothing)
 
             If bOK = False Then
                 'in case the strategy is looking for a new location
@@ -369,7 +369,7 @@ Partial Public Class CStrategyManager
             ' read after GetStrategiesInfo may have run. The second bOK is not checked.
             MyIniFile.Dispose()
             MyIniFile = New CIni(sStrategyPath, "Ini") 'CIniFile 20090611, 20120602
-            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized)
+            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized, Nothing)
 
             MyIniFile.Dispose()
 
@@ -393,7 +393,7 @@ Partial Public Class CStrategyManager
             MyIniFile = New CIni(sStrategyPath, "Ini") 'CIniFile 20090611, 20120602
             ' This first read only decides whether GetStrategiesInfo runs. Its flags are
             ' overwritten by the second read.
-            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized)
+            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized, Nothing)
             If bOK = False Then
                 'in case the strategy is looking for a new location
                 GetStrategiesInfo(rgtsrStrategies, False)
@@ -403,7 +403,7 @@ Partial Public Class CStrategyManager
             ' read after GetStrategiesInfo may have run. The second bOK is not checked.
             MyIniFile.Dispose()
             MyIniFile = New CIni(sStrategyPath, "Ini") 'CIniFile 20090611, 20120602
-            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized)
+            bOK = CStrategyMain.GetStrategyInfo(MyIniFile, bIsMechanical, bIsMultiSymbol, bIsNonOptimized, Nothing)
 
             MyIniFile.Dispose()
 

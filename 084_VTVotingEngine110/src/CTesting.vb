@@ -2245,7 +2245,7 @@ Public Class CTesting
          oTesting.CreateDataSet(nPos, oDPTest, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
          CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
-         oDPTest.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
+         oDPTest.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
 
          ' Realistic data
          ResizeDPArrays(oDPTest, 4)
@@ -2602,7 +2602,7 @@ Public Class CTesting
 
                   CType(oDPTest, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDPTest.Period, CType(oDPTest, CDP).TradePeriodPC, CType(oDPTest, CDP).GetDPMgr(), Nothing, Nothing, True)
 
-                  oDPTest.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
+                  oDPTest.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oDPTest.Symbol, oDPTest.Country, oDPTest.Exchange, oDPTest.SymbolType)
 
                   ' Get the buy and sell signals in order to draw annotations
                   ' For futures options, one year back may not yet have price data for an option
@@ -2624,7 +2624,7 @@ Public Class CTesting
                   If nPr2 > 0 Then oSignal.AddSignal(ZenveLor.enuSignals.enuSignalsExit, nPr2 - 1)
 
                   ' Now plot
-                  oVoteLine.Initialize(oChart, oDPTest, enuPeriodicity.enuPeriodDaily, 1, "", enuPlotType.enuPlotTypeSystem)
+                  oVoteLine.Initialize(oChart, oDPTest, enuPeriodicity.enuPeriodDaily, 1, "", enuPlotType.enuPlotTypeSystem, enuPCDChartZone.enuChartZoneSystemPlot)
                   oVoteLine.Name = oStop.Name & " (" & sParam & ")"
 
                   oStop.Plot(oDPTest, oSignal, goIndiLib, oVoteLine, anZigZag, anZigZag)
@@ -2887,7 +2887,7 @@ Public Class CTesting
 
                      ' Change all prices in the future
                      'Bug 1261
-                     oDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+                     oDP.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
                      ' The bug was found by moving past 200 days because nobody tests past that far in
                      For nPriceInd = 0 To GetNumPositionTests(oStop.PositionBased) - 1
@@ -3192,7 +3192,7 @@ Public Class CTesting
 
       oDP.Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, New CPeriod(nPeriodicity, nCompression), oTradePeriodPC, Nothing, Nothing, Nothing, True)
       oDP.SetNumRec(lNumRec)
-      CType(oDP, CNSDPBase).OptionData = goGlobals.goOptionsDataManager.LoadOptionable(CType(oDP, CNSDPBase).Symbol, CType(oDP, CNSDPBase).Country, CType(oDP, CNSDPBase).Exchange, CType(oDP, CNSDPBase).SymbolType)
+      CType(oDP, CNSDPBase).OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(CType(oDP, CNSDPBase).Symbol, CType(oDP, CNSDPBase).Country, CType(oDP, CNSDPBase).Exchange, CType(oDP, CNSDPBase).SymbolType)
 
       ' Data set 0 starts from 56.2 and any other from 55.8, so the two runs see different price
       ' levels.
@@ -3288,7 +3288,7 @@ Public Class CTesting
          oTesting.CreateDataSet(0, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
 
          CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
-         oDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+         oDP.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
          ' Realistic data
          ResizeDPArrays(oDP, 4)

@@ -101,6 +101,33 @@ Partial Public Class CTradeScope
 
 #End Region
 
+    ''' <summary>
+    ''' The scope sName: a strategy's (bStrategy, its tables in the strategy database sPath) or a
+    ''' stand-alone one (its own database in the program folder's TradeScope\).
+    ''' </summary>
+    Public Sub New(ByVal sName As String, ByVal sPath As String, ByVal bStrategy As Boolean)
+        msName = sName
+        mbStrategy = bStrategy
+        If bStrategy Then
+            msPath = sPath
+            msStrategy = System.IO.Path.GetFileNameWithoutExtension(sPath)
+        Else
+            msPath = AppPath & CTradeScopeManager.TSDIR & sName & ".otd"
+        End If
+        mcolVariables = New Collection
+        mcolTimeframes = New SortedList
+        mcolSymbolLookup = New Dictionary(Of String, SortedList)
+        mcolSymbolGrid = New Dictionary(Of String, Single(,))
+    End Sub
+
+    Partial Public Structure TypeScopeLookup
+        ''' <summary>An entry for the bins anDiscreteData with nTotalBins price bins (all 0).</summary>
+        Public Sub New(ByVal anDiscreteData() As Integer, ByVal nTotalBins As Integer)
+            Me.anDiscreteData = anDiscreteData
+            ReDim afProbability(nTotalBins - 1)
+        End Sub
+    End Structure
+
 #Region "Methods"
 
     Public Sub DeleteData()

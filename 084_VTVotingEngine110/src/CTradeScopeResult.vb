@@ -36,6 +36,24 @@ Public Class CTradeScopeResult
     ''' decides. For example, with equal scope and flag and an argument build date later than the
     ''' stored one, the result is positive.
     ''' </summary>
+    ''' <summary>
+    ''' A forecast: the price boundaries and their probabilities, from nNumSamples samples of the
+    ''' scope sScope (built dDateBuilt) for the bar of dDate, measured from fAnchor. bSymbol tells a
+    ''' symbol's own lookup from the global one; bSymbolRun is kept apart from it.
+    ''' </summary>
+    Public Sub New(ByVal afPriceBoundaries() As Single, ByVal afProbabilities() As Single, ByVal nOutlook As Integer, ByVal nNumSamples As Integer, ByVal sScope As String, ByVal bSymbol As Boolean, ByVal bSymbolRun As Boolean, ByVal fAnchor As Single, ByVal dDate As Date, ByVal dDateBuilt As Date)
+        mafPriceBoundaries = afPriceBoundaries
+        mafProbabilities = afProbabilities
+        mnOutlook = nOutlook
+        mnNumSamples = nNumSamples
+        msScope = sScope
+        mbSymbol = bSymbol
+        mbSymbolRun = bSymbolRun
+        mfAnchor = fAnchor
+        mdDate = dDate
+        mdDateBuilt = dDateBuilt
+    End Sub
+
     Public Function CompareTo(ByVal sScope As String, ByVal bSymbol As Boolean, ByVal dDate As Date, ByVal dDateBuilt As Date) As Integer
 '**********************************************************************************
 'Description: Compares sScope, bSymbol and dDateBuilt to the object's scope, 

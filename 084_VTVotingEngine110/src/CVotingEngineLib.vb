@@ -54,7 +54,7 @@ Public Class CVotingEngineLib
     Private Shared gLogicTypeNN As SortedList(Of String, CStrategyBlockBase)
 #End Region
 
-    Private moChannel As System.Runtime.Remoting.Channels.Tcp.TcpServerChannel
+    Private moChannel As System.Runtime.Remoting.Channels.Tcp.TcpChannel
 
     Public Sub InitializeRemoteChannel()
         Dim sHandledException As String = String.Empty

@@ -439,7 +439,7 @@ Partial Public Class ctlStrategyFlowChart
                 oStrategyBlock.DeleteSettings(msStrategyPath)
 
                 'Reload the block in the strategy file
-                oStrategyBlock.LoadSettings(msStrategyPath, msProfilePath, msResultsPath)
+                oStrategyBlock.LoadSettings(msStrategyPath, msProfilePath, msResultsPath, "")
 
                 'Update the block description
                 UpdateBlockDescription(oStrategyBlock.UniqueID, oStrategyBlock.Description(), Not oStrategyBlock.MechanicalExits() Or Not oStrategyBlock.NoOptimization())
@@ -490,7 +490,7 @@ Partial Public Class ctlStrategyFlowChart
                     ' TrackSignals returns how many entries it put in nSig and nRecs, and the loop
                     ' bound is read once. The early exit below relies on nRecs being in ascending
                     ' order.
-                    For nTotal = 0 To oSignals.TrackSignals(tPeriodicity, nCompression, nTrack, , bHasVote, bIntraDayOrders, nPeriodicity, nCompression2, nSig, nRecs, nStocks) - 1
+                    For nTotal = 0 To oSignals.TrackSignals(tPeriodicity, nCompression, nTrack, Nothing, bHasVote, bIntraDayOrders, nPeriodicity, nCompression2, nSig, nRecs, nStocks) - 1
                         ' A record match counts only if this track reports a vote or intraday
                         ' orders. At most one signal is taken from each track.
                         If (CInt(nRecs.GetValue(nTotal)) = nRec) And (bHasVote Or bIntraDayOrders) Then

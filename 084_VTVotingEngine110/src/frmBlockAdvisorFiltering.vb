@@ -56,7 +56,7 @@ Friend Class frmBlockAdvisorFiltering
     End Sub
     Public Sub Initialize(ByVal nMinAdvisor As Integer, ByVal nCutoffType As CBlockAdvisorFiltering.enuCutoffType, ByVal oStopNBar As ZenveLor.CStopBase, ByVal oStopNPP As ZenveLor.CStopBase, ByVal bReversingSignals As Boolean, ByVal nOptimizeBy As ZenveLor.enuCalculationType)
         ' The embedded control owns all inputs; this form only forwards to it.
-        ctlAdvisorFiltering1.Initialize(nMinAdvisor, nCutoffType, oStopNBar, oStopNPP, bReversingSignals, nOptimizeBy)
+        ctlAdvisorFiltering1.Initialize(nMinAdvisor, nCutoffType, oStopNBar, oStopNPP, bReversingSignals, nOptimizeBy, Nothing)
     End Sub
 
     Public Sub GetValues(ByRef nMinAdvisor As Integer, ByRef nCutoffType As CBlockAdvisorFiltering.enuCutoffType, ByVal oStopNBar As ZenveLor.CStopBase, ByVal oStopNPP As ZenveLor.CStopBase, ByRef bReversingSignals As Boolean, ByRef nOptimizeBy As ZenveLor.enuCalculationType)

@@ -328,9 +328,9 @@ Partial Friend Class frmBlockConsensusSettings
 		
 		oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
 		oConn.Open()
-		mbMatrixExist = oMatrix.CheckMatrixExistance(oConn, msUniqueID)
-		mbStatsExist = oMatrix.CheckStatsExistance(oConn, msUniqueID)
-		mbSamplesExist = oMatrix.CheckDataExistance(oConn, msUniqueID)
+		mbMatrixExist = oMatrix.CheckMatrixExistance(oConn, msUniqueID, Nothing, Nothing)
+		mbStatsExist = oMatrix.CheckStatsExistance(oConn, msUniqueID, Nothing, Nothing)
+		mbSamplesExist = oMatrix.CheckDataExistance(oConn, msUniqueID, Nothing, Nothing)
 		oConn.Close()
 		oConn.Dispose()
 		

@@ -63,7 +63,7 @@ Friend Class frmBlockFilterProbe
         For i = 0 To oSignals.NumFilters(oPeriod.Periodicity, oPeriod.Compression) - 1
             oSignals.TrackFilter(oPeriod.Periodicity, oPeriod.Compression, i, _
                 sFilterName, _
-                sLongCondit, sShortCondit, _
+                sLongCondit, _
                 aFilterLongSig, aFilterShortSig)
 
             drNew = mdtFilters.NewRow

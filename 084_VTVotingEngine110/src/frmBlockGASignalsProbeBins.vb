@@ -24,6 +24,24 @@ Public Class frmBlockGASignalsProbeBins
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' The bins of one gene: a system's signal states (bSystemBased), the two values of a boolean
+    ''' operator (bBoolOperator), or the ranges between an indicator's thresholds afBins.
+    ''' </summary>
+    Public Sub New(ByVal bSystemBased As Boolean, ByVal bBoolOperator As Boolean, ByVal afBins() As Single)
+        MyBase.New()
+        InitializeComponent()
+        Me.Icon = New System.Drawing.Icon(AppPath() & "\Bitmaps\VelmeVik.ico")
+        mdtBins = New System.Data.DataTable
+        If bSystemBased Then
+            SetupSystem()
+        ElseIf bBoolOperator Then
+            SetupBoolean()
+        Else
+            SetupIndicator(afBins)
+        End If
+    End Sub
+
     Private Sub SetupSystem()
         mdtBins.Columns.Add(TL("Bin"), System.Type.GetType("System.String"))
         mdtBins.Columns.Add(TL("Signal"), System.Type.GetType("System.String"))

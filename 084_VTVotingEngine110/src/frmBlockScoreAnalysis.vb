@@ -183,7 +183,7 @@ Friend Class frmBlockScoreAnalysis
             mbLongReset = True
         End If
 
-        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
+        ctlAIEditor1.Initialize(colInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset), Nothing)
         ctlAIEditor1.EnableCopyPaste = False
         ctlAIStats1.Initialize()
 
@@ -567,7 +567,7 @@ Friend Class frmBlockScoreAnalysis
         Try
             If mbShowLong <> optLongs.Checked Then
                 mbShowLong = optLongs.Checked
-                ctlAIEditor1.Initialize(mcolInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset))
+                ctlAIEditor1.Initialize(mcolInputs, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName, False, modAITypes.enuAIType.enuNeuralNetwork, False, True, mbShowLong, IIf(mbShowLong, mbLongReset, mbShortReset), Nothing)
                 ctlAIEditor1.EnableCopyPaste = mbLongReset And mbShortReset
 
                 If mbInitialized Then

@@ -17,6 +17,32 @@ Public Module modAIUtils
 		Public nIterationsLong As Integer
 		Public nIterationsShort As Integer
 		Public tBinSettings As VelnoMex.modAITypes.TypeBinSettings
+		''' <summary>An input that is a system's measurement nIndexSystemMeas.</summary>
+		Public Sub New(ByVal nNumber As Integer, ByVal sFormula As String, ByVal sCondition As String, ByVal oSystem As ZenveLor.CSystemBase, ByVal nIndexSystemMeas As Integer, ByVal sSymbol As String, ByVal nTimeframe As Integer, ByVal bDynamic As Boolean, ByVal nTolerance As Integer, ByVal nSignal As VelnoMex.modAITypes.enuAISignalType, ByVal bRequired As Boolean, ByVal bDisabledLong As Boolean, ByVal bDisabledShort As Boolean, ByVal nIterationsLong As Integer, ByVal nIterationsShort As Integer, ByVal tBinSettings As VelnoMex.modAITypes.TypeBinSettings)
+			Me.New(nNumber, sFormula, sCondition, sSymbol, nTimeframe, bDynamic, nSignal, VelnoMex.modAITypes.enuAIMeasurementType.enuSystemMeas, bRequired, bDisabledLong, bDisabledShort, nIterationsLong, nIterationsShort, tBinSettings)
+			Me.oSystem = oSystem
+			Me.nIndexSystemMeas = nIndexSystemMeas
+			Me.nTolerance = nTolerance
+		End Sub
+
+		''' <summary>An input that is a formula (a measurement) of type nType.</summary>
+		Public Sub New(ByVal nNumber As Integer, ByVal sFormula As String, ByVal sCondition As String, ByVal sSymbol As String, ByVal nTimeframe As Integer, ByVal bDynamic As Boolean, ByVal nSignal As VelnoMex.modAITypes.enuAISignalType, ByVal nType As VelnoMex.modAITypes.enuAIMeasurementType, ByVal bRequired As Boolean, ByVal bDisabledLong As Boolean, ByVal bDisabledShort As Boolean, ByVal nIterationsLong As Integer, ByVal nIterationsShort As Integer, ByVal tBinSettings As VelnoMex.modAITypes.TypeBinSettings)
+			Me.nNumber = nNumber
+			Me.sFormula = sFormula
+			Me.sCondition = sCondition
+			Me.sSymbol = sSymbol
+			Me.nTimeframe = nTimeframe
+			Me.bDynamic = bDynamic
+			Me.nSignal = nSignal
+			Me.nType = nType
+			Me.bRequired = bRequired
+			Me.bDisabledLong = bDisabledLong
+			Me.bDisabledShort = bDisabledShort
+			Me.nIterationsLong = nIterationsLong
+			Me.nIterationsShort = nIterationsShort
+			Me.tBinSettings = tBinSettings
+		End Sub
+
 	End Structure
 
 	<System.Serializable()> _

@@ -3,14 +3,6 @@ Namespace Global.MicroPred
     Public Class clsNetwork
     End Class
 End Namespace
-Namespace Global.VelnoMex
-    Public Class ctlDropDownButton : Inherits Button
-        Public Event DropdownClick As EventHandler
-        Public Property ButtonText As String
-        Public Sub ShowContextMenu()
-        End Sub
-    End Class
-End Namespace
 Public Class ctlBlockSystemRanking : Inherits UserControl
 End Class
 Public Interface INSOptimize
@@ -23,9 +15,5 @@ Public MustInherit Class CBlockGASignals : Inherits CStrategyBlockBase
         a
     End Enum
     Public Sub ResetGAData()
-    End Sub
-End Class
-Partial Public MustInherit Class CBlockScoring
-    Public Sub GetObjectData(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext) Implements System.Runtime.Serialization.ISerializable.GetObjectData
     End Sub
 End Class

@@ -14,9 +14,7 @@ Imports ZenveLor.modOTError
 Imports ZenveLor.modErrorHandler
 Imports Microsoft.VisualBasic.ApplicationServices
 
-<ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")>
 Partial Public Class CBatchDownload
-	Implements ZenveLor.IOmniDataBatchDownload
 	
 	''' <summary>
 	''' Returns 1/1/1900 when no database is installed for the country and type. After a logged
@@ -154,7 +152,7 @@ Partial Public Class CBatchDownload
 	''' Otherwise atSymbols is used and nNumSymbols gives its count. Symbols without history are
 	''' skipped but still advance the progress bar.
 	''' </summary>
-	Public Sub ExportDataToMetastock(ByVal hWndParent As IntPtr, ByVal sMetaStockPath As String, ByVal nProfileMode As ZenveLor.enuProfileMode, ByVal anSymbolType() As ZenveLor.enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bAll As Boolean, ByVal atSymbols() As ZenveLor.tSymbol, ByVal nNumSymbols As Integer) Implements ZenveLor.IOmniDataBatchDownload.ExportDataToMetastock
+	Public Sub ExportDataToMetastock(ByVal hWndParent As IntPtr, ByVal sMetaStockPath As String, ByVal nProfileMode As ZenveLor.enuProfileMode, ByVal anSymbolType() As ZenveLor.enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bAll As Boolean, ByVal atSymbols() As ZenveLor.tSymbol, ByVal nNumSymbols As Integer)
 		Dim sErrString As String
 		
 		Dim adEODDate() As Date
@@ -247,7 +245,7 @@ Partial Public Class CBatchDownload
 	''' not installed. Returns 0 when no record is corrupted. Otherwise it returns the number of
 	''' corrupted records found, even if cancellation stopped the repair early.
 	''' </summary>
-	Public Function FixOmniScanCache(ByVal sCountry As String, ByVal nSymbolType As ZenveLor.enuSymbolType) As Integer Implements ZenveLor.IOmniDataBatchDownload.FixOmniScanCache
+	Public Function FixOmniScanCache(ByVal sCountry As String, ByVal nSymbolType As ZenveLor.enuSymbolType) As Integer
 		Dim sErrString As String
 		
 		Dim nCorruptedSymbols As Integer

@@ -2,9 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-<Microsoft.VisualBasic.ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")> _
 Partial Public Class CBatchDownload
-    Implements ZenveLor.IOmniDataBatchDownload
 
     ''' <summary>
     ''' The per-symbol-type arrays here are indexed the same way as manSymbolType.
@@ -34,7 +32,7 @@ Partial Public Class CBatchDownload
     ''' if any symbol type's download reported a database update. An entry of -1 in the symbol type
     ''' array marks a type to skip.
     ''' </summary>
-    Public Function DownloadBatch(ByVal nWndParent As IntPtr, ByVal sUserID As String, ByVal sPassWord As String, ByRef anSymbolType() As ZenveLor.enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal nNumSymbolTypesInstalled As Integer, ByVal adLastCompleteDate() As Date, ByVal adLastUpdatedDate() As Date, ByVal adFundamentalsDate() As Date, ByVal adFundamentalsLastUpdated() As Date, ByVal adFundamentalsHistoryLastUpdated() As Date, ByVal aoSubscriptions() As CSubscriptionCollection, ByRef abSymbolsDBUpdated() As Boolean, ByRef abFieldsListUpdated() As Boolean, ByVal bUpdateHistory As Boolean, ByVal bSilent As Boolean, ByVal bData As Boolean, ByVal bSelectesScansOnly As Boolean, ByVal bMoveToLeftOfFL As Boolean) As Boolean Implements ZenveLor.IOmniDataBatchDownload.DownloadBatch
+    Public Function DownloadBatch(ByVal nWndParent As IntPtr, ByVal sUserID As String, ByVal sPassWord As String, ByRef anSymbolType() As ZenveLor.enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal nNumSymbolTypesInstalled As Integer, ByVal adLastCompleteDate() As Date, ByVal adLastUpdatedDate() As Date, ByVal adFundamentalsDate() As Date, ByVal adFundamentalsLastUpdated() As Date, ByVal adFundamentalsHistoryLastUpdated() As Date, ByVal aoSubscriptions() As CSubscriptionCollection, ByRef abSymbolsDBUpdated() As Boolean, ByRef abFieldsListUpdated() As Boolean, ByVal bUpdateHistory As Boolean, ByVal bSilent As Boolean, ByVal bData As Boolean, ByVal bSelectesScansOnly As Boolean, ByVal bMoveToLeftOfFL As Boolean) As Boolean
         Dim adGWPercent() As Double
         Dim adOverallPercent() As Double
 

@@ -9,9 +9,7 @@ Imports VTWeb110
 Imports VTOmniVestAPI110
 Imports OTError = ZenveLor.modOTError
 
-<ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")> _
 Partial Public Class CBatchDownload
-    Implements IOmniDataBatchDownload
 
 #Region "History Update"
 
@@ -82,8 +80,7 @@ Partial Public Class CBatchDownload
             ByVal nNumSymbolTypes As Integer, _
             ByVal bSilent As Boolean, _
             ByVal bForceUpdate As Boolean, _
-            ByVal bMaintenanceMode As Boolean) _
-        Implements IOmniDataBatchDownload.UpdateHistory
+            ByVal bMaintenanceMode As Boolean)
 
         Dim e As Exception
         Dim nSymbolType As Integer

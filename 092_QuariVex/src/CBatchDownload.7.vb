@@ -13,9 +13,7 @@ Imports VelnoMex.modUtility
 Imports VelnoMex.modAppUtils
 
 
-<ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")> _
 Partial Public Class CBatchDownload
-    Implements IOmniDataBatchDownload
 
 
     Function DownloadSymbolInternal(ByVal tSymbol As TypeSymbol) As Boolean

@@ -9,9 +9,7 @@ Imports System.Net.Sockets
 Imports System.Runtime.InteropServices
 Imports ICSharpCode
 
-<ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")> _
 Partial Public Class CBatchDownload
-    Implements IOmniDataBatchDownload
 
     ''' <summary>
     ''' Quote history file count at which compaction is required, before the margin is added.
@@ -33,7 +31,7 @@ Partial Public Class CBatchDownload
             Return mbInDataUpdated
         End Get
     End Property
-    Public ReadOnly Property IsOmniDataCurrentFeed() As Boolean
+    Public ReadOnly Property IsOmniDataCurrentFeed() As Boolean Implements IOmniDataBatchDownload.IsOmniDataCurrentFeed
         Get
             Dim nativeStackTrace As String = String.Empty
             Try
@@ -212,7 +210,7 @@ Partial Public Class CBatchDownload
     End Sub
 
     Public Function IsOptionableSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, _
-                                       ByVal nSymbolType As enuSymbolType, ByRef bOptionable As Boolean) As Boolean
+                                       ByVal nSymbolType As enuSymbolType, ByRef bOptionable As Boolean) As Boolean Implements IOmniDataBatchDownload.IsOptionableSymbol
         Dim nativeStackTrace As String = String.Empty
         Try
             Return False
@@ -293,7 +291,7 @@ Partial Public Class CBatchDownload
 #End Region
 
 #Region "DownloadBatch"
-    Public Function DownloadBatch(ByVal nWndParent As Integer, ByVal bSilent As Boolean, ByRef anSymbolType() As enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bData As Boolean, ByVal bSelectedScansOnly As Boolean, ByVal bMoveToLeftOfFL As Boolean, ByRef abSymbolsDBUpdated() As Boolean, ByRef abFieldsListUpdated() As Boolean) As Boolean
+    Public Function DownloadBatch(ByVal nWndParent As Integer, ByVal bSilent As Boolean, ByRef anSymbolType() As enuSymbolType, ByVal nNumSymbolTypes As Integer, ByVal bData As Boolean, ByVal bSelectedScansOnly As Boolean, ByVal bMoveToLeftOfFL As Boolean, ByRef abSymbolsDBUpdated() As Boolean, ByRef abFieldsListUpdated() As Boolean) As Boolean Implements IOmniDataBatchDownload.DownloadBatch
         Dim adLastCompleteDate() As DateTime
         Dim adLastSubscriptionsUpdatedDate() As DateTime
         Dim adFundamentalsDate() As DateTime

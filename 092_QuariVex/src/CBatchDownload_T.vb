@@ -19,9 +19,7 @@ Imports SharpZLib = ICSharpCode.SharpZipLib
 Imports ZenveLor.modLocal
 Imports ZenveLor.modIO
 
-<ComClass("765AC031-86C9-47FA-96EE-F067AA4DF0C3", "00E581C6-BB4C-4B49-9A0E-2AD51BC1D7C6", "0FB859B8-0790-4BFC-9601-153BD869F2EA")>
 Partial Public Class CBatchDownload
-	Implements IOmniDataBatchDownload
 
     Private Sub ReleaseCacheMemory(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType)
         ' unload the one file cache if database is not used for partial batch download		

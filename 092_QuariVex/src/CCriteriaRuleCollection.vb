@@ -7,8 +7,7 @@ Imports ZenveLor.modOTError
 ''' Exposed to COM under these three fixed GUIDs (class, interface, events), so changing any of them
 ''' breaks clients registered against the old ones.
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
- ComClass("C37393B6-2376-4F9C-B78A-A52B64DC330B", "102B4976-F5E9-4AF7-A7F9-7BEEC088FC18", "5FD11072-340B-42B3-B7E7-8C245A59DEEF")> Public Class CCriteriaRuleCollection
+<ComClass("C37393B6-2376-4F9C-B78A-A52B64DC330B", "102B4976-F5E9-4AF7-A7F9-7BEEC088FC18", "5FD11072-340B-42B3-B7E7-8C245A59DEEF")> Public Class CCriteriaRuleCollection
 	Inherits System.Collections.CollectionBase
 	
 	Default Public Property Item(ByVal index As Integer) As CCriteriaRule

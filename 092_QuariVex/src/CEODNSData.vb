@@ -16,7 +16,7 @@ Partial Public Class CEODNSData
     Implements IOmniDataDownload
 
     'Data access properties
-    Public ReadOnly Property Busy() As Boolean Implements IOTDownload.Busy
+    Public ReadOnly Property Busy() As Boolean Implements IOmniDataDownload.Busy
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -31,7 +31,7 @@ Partial Public Class CEODNSData
             End Try
         End Get
     End Property
-    Public ReadOnly Property Connected() As Boolean Implements IOTDownload.Connected
+    Public ReadOnly Property Connected() As Boolean Implements IOTDownload.Connected, IOmniDataDownload.Connected
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -61,7 +61,7 @@ Partial Public Class CEODNSData
             End Try
         End Get
     End Property
-    Public ReadOnly Property VendorName() As String Implements ZenveLor.IOmniDataDownload.VendorName
+    Public ReadOnly Property VendorName() As String Implements ZenveLor.IOmniDataDownload.VendorName, IOTDownload.VendorName
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -76,7 +76,7 @@ Partial Public Class CEODNSData
             LoginResult = moLoginResult
         End Get
     End Property
-    Public Property GenerateRunTimeErrors() As Boolean Implements IOTDownload.GenerateRunTimeErrors
+    Public Property GenerateRunTimeErrors() As Boolean
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -103,7 +103,7 @@ Partial Public Class CEODNSData
         nPort = manDistrPorts(nIndex)
         nCookie = manDistrCookies(nIndex)
     End Sub
-    Public ReadOnly Property QuotesSeperate() As Boolean Implements IOTDownload.QuotesSeperate
+    Public ReadOnly Property QuotesSeperate() As Boolean Implements IOTDownload.QuotesSeperate, IOmniDataDownload.QuotesSeperate
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -322,10 +322,10 @@ Partial Public Class CEODNSData
     ''' <param name="afOpenInt">open interest array</param>
     ''' <returns>True on success, false on failure</returns>
     ''' <remarks>Used to retrieve historic data</remarks>
-    Public Function GetHistory(ByVal sSymbol As String, ByVal sExchange As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements IOTDownload.GetHistory, IOmniDataDownload.GetHistory
+    Public Function GetHistory(ByVal sSymbol As String, ByVal sExchange As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements IOTDownload.GetHistory
         Return GetHistoryEx(sSymbol, "US", sExchange, nType, dStartDate, dEndDate, nNumRecs, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
     End Function
-    Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sExchange As String, ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements IOmniDataDownload.GetHistoryEx
+    Public Function GetHistoryEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements IOmniDataDownload.DownloaHistory
         Dim sTempSymbol As String
         Dim nTimeout As TimeSpan = mnTimeout
         Dim nTry As Integer
@@ -474,7 +474,7 @@ Partial Public Class CEODNSData
     End Function
 #End Region
 
-    Public Function GetQuotesV1(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean
+    Public Function GetQuotesV1(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single) As Boolean Implements IOTDownload.GetQuote
         ' Holds one "US" entry per symbol. nNumSymbols 0 gives an empty array.
         Dim asCountry(nNumSymbols - 1) As String
         Dim i As Integer
@@ -486,7 +486,7 @@ Partial Public Class CEODNSData
         Return GetQuotesEx(nNumSymbols, asSymbols, asCountry, asExchange, anSymbolType, dQuoteDate, abSuccess, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, Nothing, Nothing)
     End Function
 
-    Public Function GetQuotesEx(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef afBid() As Single, ByRef afAsk() As Single) As Boolean Implements IOmniDataDownload.GetQuotesEx
+    Public Function GetQuotesEx(ByVal nNumSymbols As Short, ByRef asSymbols() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByVal dQuoteDate As Date, ByRef abSuccess() As Boolean, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef afBid() As Single, ByRef afAsk() As Single) As Boolean Implements IOmniDataDownload.DownloadQuotes
         Dim nTimeout As TimeSpan = mnTimeout
         Dim asTempSymbols() As String
         Dim i As Integer
@@ -526,7 +526,7 @@ Partial Public Class CEODNSData
         End Try
     End Function
 
-    Public Function GetQuote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dQuoteDate As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fClose As Single, ByRef fVolume As Single, ByRef fOpenInt As Single, ByRef fBid As Single, ByRef fAsk As Single) As Boolean
+    Public Function GetQuote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dQuoteDate As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fClose As Single, ByRef fVolume As Single, ByRef fOpenInt As Single, ByRef fBid As Single, ByRef fAsk As Single) As Boolean Implements IOmniDataDownload.DownloadQuote
         Dim sTempSymbol As String
         Dim nTry As Integer
 
@@ -653,7 +653,7 @@ Partial Public Class CEODNSData
     End Function
 #End Region
 
-    Public Function DownloadOptionChain(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef dMarketDate As Date, ByRef dLastUpdated As Date, ByRef tCallParams As TypeIVParamsDouble, ByRef tPutParams As TypeIVParamsDouble, ByRef fUnderlyingPrice As Single, ByRef fInterestRate As Single) As System.Collections.Generic.IList(Of IOptionContract)
+    Public Function DownloadOptionChain(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef dMarketDate As Date, ByRef dLastUpdated As Date, ByRef tCallParams As TypeIVParamsDouble, ByRef tPutParams As TypeIVParamsDouble, ByRef fUnderlyingPrice As Single, ByRef fInterestRate As Single) As System.Collections.Generic.IList(Of IOptionContract) Implements IOmniDataDownload.DownloadOptionChain
         Dim nTimeout As TimeSpan = mnTimeout
         Dim nOpt As Integer
         Dim oOption As COptionContract
@@ -786,7 +786,7 @@ Partial Public Class CEODNSData
         Next nTry
     End Function
 #Region "DownloadOptionableHistory function"
-    Public Function DownloadOptionableHistory(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Integer, ByRef atHistory() As TypeOptionableHistoryRecord) As Boolean
+    Public Function DownloadOptionableHistory(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType, ByVal dStartDate As Date, ByVal dEndDate As Date, ByRef nNumRecs As Integer, ByRef atHistory() As TypeOptionableHistoryRecord) As Boolean Implements IOmniDataDownload.DownloadOptionableHistory
         Dim nTimeout As TimeSpan = mnTimeout
         Dim nTry As Integer
 

@@ -904,13 +904,4 @@ Partial Public Class CFileDatabase
     Public Sub GetSymbolListFromFiles(ByVal sCountry As String, ByVal sList As String, ByRef atSymbols() As TypeHistoryInfo, ByRef nNumSymbols As Integer, ByVal oThread As CThread)
         GetSymbolListFromFiles(sCountry, sList, atSymbols, nNumSymbols, oThread, "", "", #1/1/1900#, Nothing)
     End Sub
-
-    ''' <summary>
-    ''' Write-only. GetFilteredSymbolList applies the value to the database on each funds query.
-    ''' </summary>
-    Public WriteOnly Property FundsGroups() As enuFundsGroups
-        Set(value As enuFundsGroups)
-            mnFundsGroups = value
-        End Set
-    End Property
 End Class

@@ -45,7 +45,7 @@ Partial Public Class CFileDatabase
     ''' <param name="nNumSymbols">Attains the number of symbols that were retrieved.</param>
     ''' <param name="sStartWithLetter">If not empty, obtain only those symbols whose name starts with this string.</param>
     ''' <param name="sStartSymbol">If not empty, obtain only symbols that follow this symbol alphabetically.</param>
-    Overloads Public Sub GetSymbolListFromFiles(ByVal sCountry As String, ByVal sList As String, _
+    Public Sub GetSymbolListFromFiles(ByVal sCountry As String, ByVal sList As String, _
         ByRef atSymbols As TypeHistoryInfo(), ByRef nNumSymbols As Integer, _
         ByVal oThread As CThread, ByVal sStartWithLetter As String, ByVal sStartSymbol As String, _
         ByVal dCutOffDate As Date, ByRef oList As List(Of String))

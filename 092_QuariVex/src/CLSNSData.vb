@@ -69,7 +69,7 @@ Imports VelnoMex
         End Try
     End Sub
 
-    Public ReadOnly Property VendorName() As String
+    Public ReadOnly Property VendorName() As String Implements INSLoadSave.VendorName
         Get
             Const sPROC_NAME As String = "CLSNSData.VendorName"
 
@@ -97,7 +97,7 @@ Imports VelnoMex
         End Get
     End Property
 
-    Private ReadOnly Property INSLoadSave_Database(ByVal nSymbolType As enuSymbolType, ByVal bFuzzeAnswer As Boolean) As Boolean Implements INSLoadSave.Database
+    Private ReadOnly Property INSLoadSave_Database(ByVal nSymbolType As enuSymbolType, ByVal bFuzzeAnswer As Boolean) As Boolean Implements INSLoadSave.IsInstalled
         Get
             ' bFuzzeAnswer is not used. The answer depends only on whether the US database for
             ' this symbol type is installed under gsRootPath.
@@ -277,7 +277,7 @@ Imports VelnoMex
         Return VendorSymbol(sOTSymbol, sCountry, sOTExchange, nSymbolType)
     End Function
 
-    Private ReadOnly Property INSLoadSave_VendorName(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.VendorName
+    Private ReadOnly Property INSLoadSave_VendorName(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sPath As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements INSLoadSave.FullPath
         Get
             ' All the parameters are ignored, and the same vendor name is returned for every
             ' symbol.

@@ -594,7 +594,7 @@ Public Class CMarketScansManager
 #End Region
 
 #Region "Scan lists export functions"
-    Public Function GetListsEx(ByRef asListsNames() As String, ByRef asListsIds() As String) As Integer
+    Public Function GetListsEx(ByRef asListsNames() As String, ByRef asListsIds() As String) As Integer Implements IMarketScans.GetLists
 
         Dim sNativeStack As String = String.Empty
         Try
@@ -634,7 +634,7 @@ Public Class CMarketScansManager
 
     End Function
 
-    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As tSymbol) As Integer
+    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As tSymbol) As Integer Implements IMarketScans.GetListSymbols
 
         Dim sNativeStack As String = String.Empty
         Try

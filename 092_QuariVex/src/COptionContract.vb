@@ -234,6 +234,21 @@ Public Class COptionContract
 		End Get
 	End Property
 
+	''' <summary>
+	''' The chain's quote carries no prior high and low: the prior bar is taken at its close.
+	''' </summary>
+	Public ReadOnly Property PrevHigh() As Single Implements IOptionContract.PrevHigh
+		Get
+			Return mfPrevClose
+		End Get
+	End Property
+
+	Public ReadOnly Property PrevLow() As Single Implements IOptionContract.PrevLow
+		Get
+			Return mfPrevClose
+		End Get
+	End Property
+
 	Public ReadOnly Property Change() As Single Implements IOptionContract.Change
 		Get
 			Const sPROC As String = "COptionContract.Change"
@@ -545,7 +560,7 @@ Public Class COptionContract
 		End Get
 	End Property
 
-	Public Function Load(ByVal xmlNode As System.Xml.XmlNode, ByVal sUnderlyingSymbol As String) As Boolean Implements IOptionContract.Load
+	Public Function Load(ByVal xmlNode As System.Xml.XmlNode, ByVal sUnderlyingSymbol As String) As Boolean
 		Const sPROC As String = "COptionContract.Load"
 		Dim bResult As Boolean
 		Dim sTrace As String = String.Empty
@@ -595,7 +610,7 @@ Public Class COptionContract
 		Return bResult
 	End Function
 
-	Public Sub Save(ByVal xmlWriter As System.Xml.XmlTextWriter) Implements IOptionContract.Save
+	Public Sub Save(ByVal xmlWriter As System.Xml.XmlTextWriter)
 		Const sPROC As String = "COptionContract.Save"
 		Dim sTrace As String = String.Empty
 

@@ -94,7 +94,7 @@ Public Class COptionable
    ''' on or before that date. Dates before the first record give 0. With no records, or no dates,
    ''' the array is all zeros or empty.
    ''' </summary>
-   Public Function VolumeSum(ByVal bCall As Boolean, ByVal adDates As Date()) As Single()
+   Public Function VolumeSum(ByVal bCall As Boolean, ByVal adDates As Date()) As Single() Implements IOptionable.VolumeSum
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
       Dim nWhere As Integer
@@ -163,7 +163,7 @@ Public Class COptionable
    ''' Same lookup as VolumeSum, but it reads the open-interest sums. Dates before the first record
    ''' give 0.
    ''' </summary>
-   Public Function OpenInterestSum(ByVal bCall As Boolean, ByVal adDates As Date()) As Single()
+   Public Function OpenInterestSum(ByVal bCall As Boolean, ByVal adDates As Date()) As Single() Implements IOptionable.OpenInterestSum
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
       Dim nWhere As Integer
@@ -218,7 +218,7 @@ Public Class COptionable
    ''' <summary>
    '''   Returns the first date (earliest) for which this optionable has data.
    ''' </summary>
-   Public ReadOnly Property HistoryStartDate As Date
+   Public ReadOnly Property HistoryStartDate As Date Implements IOptionable.HistoryStartDate
 
       Get
          Dim sErrDesc As String = String.Empty   ' Native error description.
@@ -246,7 +246,7 @@ Public Class COptionable
    ''' dDate selects the newest record. Returns False and leaves tModeledData unchanged when there
    ''' are no records or the date is earlier than the first record.
    ''' </summary>
-   Public Function GetModeledDataRecord(ByVal dDate As Date, ByRef tModeledData As TypeOptionableHistoryRecord) As Boolean
+   Public Function GetModeledDataRecord(ByVal dDate As Date, ByRef tModeledData As TypeOptionableHistoryRecord) As Boolean Implements IOptionable.GetModeledDataRecord
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
       Dim nWhere As Integer
@@ -293,7 +293,7 @@ Public Class COptionable
    Public Function GetIndexOf( _
       ByVal fStrike As Single, _
       ByVal dExpDate As Date, _
-      ByVal bCall As Boolean) As Integer
+      ByVal bCall As Boolean) As Integer Implements IOptionable.GetIndexOf
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -480,7 +480,7 @@ Public Class COptionable
    ''' Both sides must hold at least one contract. A chain with only calls or only puts counts as no
    ''' chain.
    ''' </summary>
-   Public ReadOnly Property HasChain() As Boolean
+   Public ReadOnly Property HasChain() As Boolean Implements IOptionable.HasChain
 
       Get
          Dim sErrDesc As String = String.Empty   ' Native error description.
@@ -590,7 +590,7 @@ Public Class COptionable
 
    End Property
 
-   Public Property LastUpdated() As Date
+   Public Property LastUpdated() As Date Implements IOptionable.LastUpdated
 
       Get
          Dim sErrDesc As String = String.Empty   ' Native error description.
@@ -611,7 +611,7 @@ Public Class COptionable
       End Set
    End Property
 
-   Public Property CallParams() As TypeIVParamsDouble Implements IOptionable.CallParams
+   Public Property CallParams() As TypeIVParamsDouble
 
       Get
          Dim sErrDesc As String = String.Empty   ' Native error description.
@@ -635,7 +635,7 @@ Public Class COptionable
 
    End Property
 
-   Public Property PutParams() As TypeIVParamsDouble Implements IOptionable.PutParams
+   Public Property PutParams() As TypeIVParamsDouble
 
       Get
          Dim sErrDesc As String = String.Empty   ' Native error description.
@@ -1108,7 +1108,7 @@ Public Class COptionable
    Public Function GetSortedChainGroupedByDate( _
       ByVal bCall As Boolean, _
       ByVal dCurrentDate As Date _
-   ) As SortedList(Of Date, IOptionContract())
+   ) As SortedList(Of Date, IOptionContract()) Implements IOptionable.GetSortedChainGroupedByDate
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1154,7 +1154,7 @@ Public Class COptionable
    ''' </summary>
    Public Function GetSortedHistChainGroupedByDate( _
       ByVal bCall As Boolean _
-   ) As SortedList(Of Date, IOptionContract())
+   ) As SortedList(Of Date, IOptionContract()) Implements IOptionable.GetSortedHistChainGroupedByDate
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1229,7 +1229,7 @@ Public Class COptionable
 
    End Function
 
-   Public Function GetHistOptionContract(ByVal sOptionContractSymbol As String) As IOptionContract
+   Public Function GetHistOptionContract(ByVal sOptionContractSymbol As String) As IOptionContract Implements IOptionable.GetHistOptionContract
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1530,7 +1530,7 @@ Public Class COptionable
    ''' The historical sorted arrays are kept here, and SortHistorical rebuilds them only when their
    ''' length differs from the chains.
    ''' </summary>
-   Public Sub ClearHistChain()
+   Public Sub ClearHistChain() Implements IOptionable.ClearHistChain
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1553,7 +1553,7 @@ Public Class COptionable
    ''' Releases the historical chains and the lookup cache, unless the optionable is referenced and
    ''' bForce is False.
    ''' </summary>
-   Public Sub ClearTempCache(ByVal bForce As Boolean)
+   Public Sub ClearTempCache(ByVal bForce As Boolean) Implements IOptionable.ClearTempCache
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1585,7 +1585,7 @@ Public Class COptionable
    ''' The sorted arrays are left as they are. Sort and Chain notice the new contract only because
    ''' the counts no longer match.
    ''' </summary>
-   Public Sub AddContract(ByVal oContract As IOptionContract) Implements IOptionable.AddContract
+   Public Sub AddContract(ByVal oContract As IOptionContract)
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1886,7 +1886,7 @@ Public Class COptionable
    '''   new live chain for this optionable to be applied
    '''   using new batch calls to QSAddContract.
    ''' </summary>
-   Public Sub BeginChainUpdate() Implements IOptionable.BeginChainUpdate
+   Public Sub BeginChainUpdate()
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 
@@ -1908,7 +1908,7 @@ Public Class COptionable
    '''   the newly imported chain later in sequence, so
    '''   a sort may be invoked to prepare for that.
    ''' </summary>
-   Public Sub EndChainUpdate() Implements IOptionable.EndChainUpdate
+   Public Sub EndChainUpdate()
 
       Dim sErrDesc As String = String.Empty   ' Native error description.
 

@@ -58,7 +58,7 @@ Public Class COptionsDataManager
     ''' When the user is not entitled or goDBCD is Nothing, this returns without logging.
     ''' Authorization for the V2 module takes priority over the older module.
     ''' </summary>
-    Public Sub Initialize(sDatabasePath As String) Implements IOptionsDataManager.Initialize
+    Public Sub Initialize(sDatabasePath As String)
 
         Dim sNativeError As String = ""
 
@@ -98,7 +98,7 @@ Public Class COptionsDataManager
         End Try
     End Sub
 
-    Public Sub Terminate() Implements IOptionsDataManager.Terminate
+    Public Sub Terminate()
 
         Dim sNativeError As String = ""
 

@@ -6,7 +6,6 @@ Imports VTEditor110.CFileDatabase
 Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports ZenveLor
-Imports ZenveLor.IOmniScansList
 Imports VTVBA110
 
 <Microsoft.VisualBasic.ComClass("50538CEA-B5D7-4E5A-BEA9-2B8A4499011C", "FDB915B0-0C69-49DD-8188-1499E3AF2216", "10955AD4-D6FD-47E3-8F45-129C174D5B9A")> Partial Public Class CSymbolList
@@ -75,7 +74,7 @@ Imports VTVBA110
 
     Private moStaticSymbols As HashSet(Of String)
 
-    Public Property VTGroupName As String Implements IOmniScansList.VTGroupName
+    Public Property VTGroupName As String
         Get
             Const sFUNCTION_NAME As String = "get_VTGroupName"
             Dim sCurrentError As String = String.Empty
@@ -348,7 +347,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property ListName() As String Implements IOmniScansList.ListName
+    Public Property ListName() As String Implements IOmniScansList.Name
         Get
             Const sFUNCTION_NAME As String = "get_ListName"
             Dim sCurrentError As String = String.Empty
@@ -393,7 +392,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public ReadOnly Property ListFileName() As String Implements IOmniScansList.ListFileName
+    Public ReadOnly Property ListFileName() As String
         Get
             Const sFUNCTION_NAME As String = "get_ListFileName"
             Dim sCurrentError As String = String.Empty
@@ -442,7 +441,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property ListID() As String Implements IOmniScansList.ListID
+    Public Property ListID() As String Implements IOmniScansList.Id
         Get
             Const sFUNCTION_NAME As String = "get_ListID"
             Dim sCurrentError As String = String.Empty
@@ -487,7 +486,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property ParentListID() As String Implements IOmniScansList.ParentListID
+    Public Property ParentListID() As String
         Get
             Const sFUNCTION_NAME As String = "get_ParentListID"
             Dim sCurrentError As String = String.Empty
@@ -538,7 +537,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property Description() As String Implements IOmniScansList.Description
+    Public Property Description() As String
         Get
             Const sFUNCTION_NAME As String = "get_Description"
             Dim sCurrentError As String = String.Empty
@@ -554,7 +553,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property Profile() As String Implements IOmniScansList.Profile
+    Public Property Profile() As String
         Get
             Const sFUNCTION_NAME As String = "get_Profile"
             Dim sCurrentError As String = String.Empty
@@ -608,7 +607,7 @@ Imports VTVBA110
     End Property
 
 
-    Public Property SQLText() As String Implements IOmniScansList.SQLText
+    Public Property SQLText() As String
         Get
             Const sFUNCTION_NAME As String = "get_SQLText"
             Dim sCurrentError As String = String.Empty
@@ -651,7 +650,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property UpdatePeriodically() As Boolean Implements IOmniScansList.UpdatePeriodically
+    Public Property UpdatePeriodically() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_UpdatePeriodically"
             Dim sCurrentError As String = String.Empty
@@ -668,7 +667,7 @@ Imports VTVBA110
     End Property
 
 
-    Public Property UpdateInterval() As Integer Implements IOmniScansList.UpdateInterval
+    Public Property UpdateInterval() As Integer
         Get
             Const sFUNCTION_NAME As String = "get_UpdateInterval"
             Dim sCurrentError As String = String.Empty
@@ -708,7 +707,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property IsEditable() As Boolean Implements IOmniScansList.IsEditable
+    Public Property IsEditable() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsEditable"
             Dim sCurrentError As String = String.Empty
@@ -725,7 +724,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property IsViewable() As Boolean Implements IOmniScansList.IsViewable
+    Public Property IsViewable() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsViewable"
             Dim sCurrentError As String = String.Empty
@@ -740,7 +739,7 @@ Imports VTVBA110
             mbIsViewable = Value
         End Set
     End Property
-    Public Property IsDeletable() As Boolean Implements IOmniScansList.IsDeletable
+    Public Property IsDeletable() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsDeletable"
             Dim sCurrentError As String = String.Empty
@@ -772,7 +771,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property IsAnalyzed() As Boolean Implements IOmniScansList.IsAnalyzed
+    Public Property IsAnalyzed() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsAnalyzed"
             Dim sCurrentError As String = String.Empty
@@ -811,7 +810,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Property IsAlwaysAnalyzed() As Boolean
+    Public Property IsAlwaysAnalyzed() As Boolean Implements IOmniScansList.IsAlwaysAnalyzed
         Get
             Const sFUNCTION_NAME As String = "get_IsAlwaysAnalyzed"
             Dim sCurrentError As String = String.Empty
@@ -830,7 +829,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property IsQueryBased() As Boolean Implements IOmniScansList.IsQueryBased
+    Public Property IsQueryBased() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsQueryBased"
             Dim sCurrentError As String = String.Empty
@@ -847,7 +846,7 @@ Imports VTVBA110
         End Set
     End Property
 
-    Public Property BasedOn() As String Implements IOmniScansList.BasedOn
+    Public Property BasedOn() As String
         Get
             Const sFUNCTION_NAME As String = "get_BasedOn"
             Dim sCurrentError As String = String.Empty
@@ -882,7 +881,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public ReadOnly Property IsOmniScan() As Boolean Implements IOmniScansList.IsOmniScan
+    Public ReadOnly Property IsOmniScan() As Boolean
         Get
             Const sFUNCTION_NAME As String = "get_IsOmniScan"
             Dim sCurrentError As String = String.Empty

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports ZenveLor
-Imports ZenveLor.IOmniScansList
 Imports VelnoMex
 Imports VTNDSServices110
 Imports dao

@@ -7,7 +7,6 @@ Imports System.Xml
 Imports VelnoMex
 Imports VTNDSServices110
 Imports ZenveLor
-Imports ZenveLor.IOmniScansList
 Imports VTEditor110
 Imports QuariVex.modDataGlobal
 

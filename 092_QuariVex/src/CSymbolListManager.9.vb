@@ -3,7 +3,6 @@ Imports System.Xml
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports ZenveLor
-Imports ZenveLor.IOmniScansList
 Imports VelnoMex
 
 Partial Public Class CSymbolListManager

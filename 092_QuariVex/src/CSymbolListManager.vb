@@ -5,7 +5,6 @@ Imports System.Reflection
 Imports dao
 
 Imports ZenveLor.modOTError
-Imports ZenveLor.IOmniScansList
 
 Imports VelnoMex.CPeriod
 Imports VelnoMex.CADOConnection

@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports ZenveLor.modOTError
 Imports ZenveLor.modLocalize
-Imports ZenveLor.IOmniScansList
 
 Partial Public Class ctlOmniScansV2
     Inherits ZenveLor.ctlVB6UserControlBase

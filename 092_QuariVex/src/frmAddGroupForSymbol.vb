@@ -6,9 +6,7 @@ Imports TELDAREL.AnalyticsServer
 ''' COM-visible class with fixed GUIDs. COM clients bind to these values, so they must stay
 ''' unchanged.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
-<Guid("25BE07B2-E068-4FF3-A807-84F26483EAFA"), _
- ComClass("25BE07B2-E068-4FF3-A807-84F26483EAFA", "CC5CD11C-F27E-41DA-BFE8-EF47A90708B5", "CAEA654C-96CB-4FB8-BB87-CCF4C8CCE0DF")> _
+<ComClass("25BE07B2-E068-4FF3-A807-84F26483EAFA", "CC5CD11C-F27E-41DA-BFE8-EF47A90708B5", "CAEA654C-96CB-4FB8-BB87-CCF4C8CCE0DF")> _
 Public Class frmAddGroupForSymbol
 
 #Region " SDK CONFIGURATION "

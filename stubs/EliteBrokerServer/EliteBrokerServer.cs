@@ -1,5 +1,7 @@
 // Stand-in for the vendor's Elite broker server (not here): it serves the SWLiveBase duplex
-// contract over net.tcp on 127.0.0.1 so that 034's CSWLiveEliteBrokerAPI can run its calls. It
+// contract over TCP on 127.0.0.1 (text-encoded messages: Mono's binary session encoding loses
+// its dictionary when a callback crosses a pending call) so that 034's CSWLiveEliteBrokerAPI
+// can run its calls. It
 // signs in any trader that gives an ID, keeps the accounts and orders of the run in memory,
 // numbers them, accepts every order and reports the changes through the client's callbacks. No
 // market, fills or positions: that engine is not rebuilt.
@@ -46,14 +48,7 @@ namespace EliteBrokerServer
         ISWLiveEliteBrokerClient Client { get { return OperationContext.Current.GetCallbackChannel<ISWLiveEliteBrokerClient>(); } }
 
         public void Connect() { }
-        public void Disconnect()
-        {
-            // The session ends here: its channel closes once the answer is sent, which also ends
-            // the client's callback channel.
-            bLoggedIn = false;
-            var oChannel = OperationContext.Current.Channel;
-            OperationContext.Current.OperationCompleted += (s, e) => oChannel.Close();
-        }
+        public void Disconnect() { bLoggedIn = false; }
         public void ImAlive() { }
 
         public CSWLiveResult Login(byte[] abDalrizaID, byte[] abPassword, string sClientVersion, string sProtocolVersion, string sOSVersion)
@@ -165,7 +160,7 @@ namespace EliteBrokerServer
 
     public static class Program
     {
-        /// <summary>Hosts the service on net.tcp://127.0.0.1:port/EliteBroker until stdin closes or Enter.</summary>
+        /// <summary>Hosts the service on net.tcp://127.0.0.1:port/EliteBroker.</summary>
         public static ServiceHost Start(int nPort)
         {
             var oHost = new ServiceHost(typeof(CEliteBrokerService));

@@ -47,8 +47,8 @@ namespace NeXXAPI
         }
 
         /// <summary>The bars from dStart to dStop of sPeriod: "D", "W", "M" (stamped with their last
-        /// day) or minutes (stamped with their end). The server keeps 60 days of minute bars and
-        /// ten years of days.</summary>
+        /// day, dStop's day included) or minutes (stamped with their end). The server keeps 60 days
+        /// of minute bars and ten years of days.</summary>
         public static List<Bar> Bars(string sSymbol, string sPeriod, DateTime dStart, DateTime dStop)
         {
             int nMinutes;
@@ -69,7 +69,7 @@ namespace NeXXAPI
                     }
                     continue;
                 }
-                DateTime dClose = d.AddMinutes(CLOSE) < dStop ? d.AddMinutes(CLOSE) : dStop;
+                DateTime dClose = d.AddMinutes(CLOSE) < Now() ? d.AddMinutes(CLOSE) : Now();
                 if (dClose <= d.AddMinutes(OPEN)) continue;
                 Bar oDay = Make(sSymbol, d.AddMinutes(OPEN), dClose, d);
                 int n = colBars.Count - 1;

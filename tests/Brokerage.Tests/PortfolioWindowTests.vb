@@ -44,6 +44,14 @@ Public Class PortfolioWindowTests
         oForm.Initialize(True, False, False, False, oBroker, MadeObject(Of ITradePlanManager).Make(), MadeObject(Of IOTUtility).Make(), 0)
         oForm.AccountsAdded(colAccounts)
         oForm.OpenPositionsAdded(colPositions)
+        ' The broker client answers the window's account choice through the notification routes.
+        Dim oRoutes As New CNotificationManager
+        Dim sHandle As String = ""
+        oRoutes.AdviseAccountEvents("Paper", oForm, sHandle)
+        AddHandler oForm.OnAccountChanged, Sub(sName As String)
+                                               colAccounts.SetDefaultAccount(sName)
+                                               oRoutes.NotifyAccountEvent("Paper", CNotificationManager.enuAccountEvent.enuAccountDefaultChanged, colAccounts(sName))
+                                           End Sub
         oForm.Show()
         Application.DoEvents()
 
@@ -57,7 +65,9 @@ Public Class PortfolioWindowTests
 
         oCombo.SelectedItem = "Growth"
         Application.DoEvents()
+        Assert.Equal(1, oPositions.RowCount)
         Assert.Equal("MSFT", oPositions.Columns("Symbol").CellValue(0))
+        Assert.Equal("Growth", colAccounts.DefaultAccount.AccountName)
         Assert.Equal("", ErrorLog())
         oForm.Shutdown()
     End Sub

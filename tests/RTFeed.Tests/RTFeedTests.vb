@@ -36,7 +36,7 @@ Public Class RTFeedTests
         File.Copy(Path.Combine(sOut, "Database", "ExchangeInfo.otd"), Path.Combine(msDir, "Database", "ExchangeInfo.otd"))
         File.Copy(Path.Combine(sOut, "Dlls", "Vendors.otd"), Path.Combine(msDir, "Dlls", "Vendors.otd"))
         File.WriteAllText(Path.Combine(msDir, "OTWebService.xml"),
-            "<OTWebService><Setting Name=""SS1"" Value=""127.0.0.1"" /><Setting Name=""BD1"" Value=""127.0.0.1"" /></OTWebService>")
+            "<OTWebService />")
         moService = New OTWebServiceStandIn.OTWebServiceHost(0, Path.Combine(msDir, "OTWebService.xml"))
         File.WriteAllText(Path.Combine(msDir, "Database", "VTWeb.INI"), "[URLs]" & vbCrLf & "OTWebService=" & moService.Url & vbCrLf)
 
@@ -82,12 +82,14 @@ Public Class RTFeedTests
         moManager.RequestFields(nHandle, enuField.enuFieldLast Or enuField.enuFieldBid Or enuField.enuFieldAsk)
 
         Dim oQuote As Dictionary(Of enuField, Object) = Nothing, oTrade As Dictionary(Of enuField, Object) = Nothing
+        Dim oStats As Dictionary(Of enuField, Object) = Nothing
         WaitFor(Function()
                     If mcolFields.ContainsKey(nHandle) Then
                         oQuote = mcolFields(nHandle).FirstOrDefault(Function(o) o.ContainsKey(enuField.enuFieldBid))
                         oTrade = mcolFields(nHandle).FirstOrDefault(Function(o) o.ContainsKey(enuField.enuFieldTradeTime))
+                        oStats = mcolFields(nHandle).FirstOrDefault(Function(o) o.ContainsKey(enuField.enuFieldPrevClose))
                     End If
-                    Return oQuote IsNot Nothing AndAlso oTrade IsNot Nothing
+                    Return oQuote IsNot Nothing AndAlso oTrade IsNot Nothing AndAlso oStats IsNot Nothing
                 End Function)
 
         Assert.False(mbOffUIThread)
@@ -96,6 +98,8 @@ Public Class RTFeedTests
         ' The made price keeps within a tenth of the symbol's base (150).
         Assert.InRange(CDbl(oTrade(enuField.enuFieldLast)), 135.0, 165.0)
         Assert.InRange(CDbl(oTrade(enuField.enuFieldLow)), 0.01, CDbl(oTrade(enuField.enuFieldLast)))
+        ' The day's statistics, which the feed asks the history server for once the interest is set.
+        Assert.InRange(CDbl(oStats(enuField.enuFieldPrevClose)), CDbl(oStats(enuField.enuField52WeekLow)), CDbl(oStats(enuField.enuField52WeekHigh)))
         ' Stamped in the server's time (US Eastern), handed on in the program's (here UTC).
         Assert.InRange(CDate(oTrade(enuField.enuFieldTradeTime)), Date.UtcNow.AddMinutes(-1), Date.UtcNow.AddMinutes(1))
     End Sub

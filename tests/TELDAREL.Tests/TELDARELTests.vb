@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
-Imports AnalyticsServerStandIn
 Imports GatewayServer
 Imports TELDAREL
 Imports TELDAREL.AnalyticsServer
@@ -14,11 +13,31 @@ Imports ZenveLor
 ''' reply names the analytics server.
 ''' </summary>
 Public Class TELDARELTests
-    Implements IDisposable
+    Implements IDisposable, IClassFixture(Of TELDARELTests.CAnalyticsServer)
 
-    Private ReadOnly mnAnalyticsPort As Integer = FreePort()
+    ''' <summary>
+    ''' The analytics stand-in runs as its own program for the whole class: Mono's WCF listener can
+    ''' fail on a thread of its own after it is closed, which would end the process that hosts it.
+    ''' </summary>
+    Public NotInheritable Class CAnalyticsServer
+        Implements IDisposable
+
+        Public ReadOnly Port As Integer = FreePort()
+        Private ReadOnly moProcess As Process
+
+        Public Sub New()
+            moProcess = Process.Start(New ProcessStartInfo("mono", ControlChars.Quote & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AnalyticsServer.exe") & ControlChars.Quote & " " & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            moProcess.StandardOutput.ReadLine()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            moProcess.Kill()
+            moProcess.WaitForExit()
+        End Sub
+    End Class
+
+    Private ReadOnly mnAnalyticsPort As Integer
     Private ReadOnly moGateway As New CGatewayServer
-    Private ReadOnly moAnalytics As New AnalyticsServerHost(mnAnalyticsPort)
 
     Private Shared Function FreePort() As Integer
         Dim oListener As New TcpListener(IPAddress.Loopback, 0)
@@ -27,7 +46,23 @@ Public Class TELDARELTests
         oListener.Stop()
     End Function
 
-    Public Sub New()
+    ''' <summary>
+    ''' The socket framework opens its listeners on threads of its own: wait until the port answers.
+    ''' </summary>
+    Private Shared Sub WaitForListener(ByVal nPort As Integer)
+        For nTry As Integer = 1 To 100
+            Try
+                Using oClient As New TcpClient("127.0.0.1", nPort)
+                End Using
+                Exit Sub
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    Public Sub New(ByVal oAnalytics As CAnalyticsServer)
+        mnAnalyticsPort = oAnalytics.Port
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "teldarel-" & Guid.NewGuid().ToString("N"))
         Dim nGatewayPort As Integer = FreePort()
         Dim anPorts() As Integer = Array.ConvertAll(CGatewayServer.PortKeys, Function(sKey) FreePort())
@@ -38,11 +73,11 @@ Public Class TELDARELTests
         modOTError.InitError(sDir, "TELDAREL.log")
         anPorts(Array.IndexOf(CGatewayServer.PortKeys, "AnalyticsPort")) = mnAnalyticsPort
         moGateway.Start(nGatewayPort, anPorts)
+        WaitForListener(nGatewayPort)
         modGatewayMain.Initialize()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        moAnalytics.Dispose()
         moGateway.Stop()
     End Sub
 

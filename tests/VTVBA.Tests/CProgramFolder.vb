@@ -5,8 +5,7 @@ Imports VTVBA110
 ''' <summary>
 ''' A program folder in the temp folder, with the script folders the tests write to, started as the
 ''' program starts the script IDE: error log and busy cursor (CBaseLib.InitError), the plottable
-''' factory over the indicator library, the language's indicator library, then CIDE (goIDE). The
-''' Global project is built once, empty, as at the program's start.
+''' factory over the indicator library, the language's indicator library, then CIDE (goIDE).
 ''' </summary>
 Public Class CProgramFolder
     Implements IDisposable
@@ -17,9 +16,10 @@ Public Class CProgramFolder
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "VTVBA" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
-        For Each sFolder As String In {"Indicators", "Measurements", "Errors", "..\Logs"}
+        For Each sFolder As String In {"Indicators", "Measurements", "Errors"}
             Directory.CreateDirectory(Path.Combine(Folder, "VBA", sFolder))
         Next
+        Directory.CreateDirectory(Path.Combine(Folder, "Logs"))
         modAppUtils.AppPath = Folder
         Dim oBusy As New CBusy
         Call New CBaseLib().InitError(Path.Combine(Folder, "Logs"), "VTVBA.Tests.log", oBusy, oBusy)

@@ -25,7 +25,8 @@ Public Class IDETests
         Try
             Dim oForm As Form = Application.OpenForms.OfType(Of frmIDE).Single()
             Dim tvwFiles As TreeView = Find(Of TreeView)(oForm, "TreeView1")
-            Assert.Equal({"Measurements"}, tvwFiles.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).Where(Function(s) s <> "Errors"))
+            ' Measurements and the user's own project; no indicator, system or stop folder.
+            Assert.Equal({"Measurements", "Errors"}, tvwFiles.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
 
             ' Selecting the script opens it in the editor; the edit is saved and compiled.
             Dim oEditor As Editor.TextEditorControl = Find(Of Editor.TextEditorControl)(oForm, "TextEditorControl")

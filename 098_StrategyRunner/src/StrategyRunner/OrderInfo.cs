@@ -294,7 +294,7 @@ namespace StrategyRunner
 		{
 			get
 			{
-				return (Action == IOrder.enuOrderAction.Buy || Action == IOrder.enuOrderAction.SellShort);
+				return (Action == IOrder.enuOrderAction.enuBuy || Action == IOrder.enuOrderAction.enuSellShort);
 			}
 		}
 

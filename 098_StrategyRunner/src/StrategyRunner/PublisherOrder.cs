@@ -188,8 +188,8 @@ namespace StrategyRunner
 			get
 			{
 				// Any other action, including closing actions, counts as not an entry order.
-				return this.Action == IOrder.enuOrderAction.OpenLong ||
-					this.Action == IOrder.enuOrderAction.OpenShort;
+				return this.Action == IOrder.enuOrderAction.enuBuy ||
+					this.Action == IOrder.enuOrderAction.enuSellShort;
 			}
 		}
 

@@ -2015,8 +2015,8 @@ namespace StrategyRunner
 
             // The user name and password go in encrypted form for authentication, and the plain
             // user name goes as a display field. The build date argument is sent empty.
-            ar = moProxy.Server.BeginLogin(TELDAREL.modCommGlobal.EncryptTripleDES(m_user),
-                                           TELDAREL.modCommGlobal.EncryptTripleDES(m_password),
+            ar = moProxy.Server.BeginLogin(VelnoMex.modCommGlobal.EncryptTripleDES(m_user),
+                                           VelnoMex.modCommGlobal.EncryptTripleDES(m_password),
                                            m_user, // User Name
                                            m_productName,
                                            m_productVersion,
@@ -2220,7 +2220,8 @@ namespace StrategyRunner
                     // Building the channel proxy does not contact the server. The loop therefore
                     // usually stops at the first entry, and an unreachable server only shows up
                     // later in ConnectInternal's state check or at login.
-                    moProxy = new StrategyRunnerServerChannel(icProxy, "StrategyRunnerServerTcp", serverUrl);
+                    // No endpoint configuration ships, so the binding is given here.
+                    moProxy = new StrategyRunnerServerChannel(icProxy, new NetTcpBinding(SecurityMode.None), new EndpointAddress(serverUrl));
                     modOTError.Log("Creating communication channel to {0} succeeded.", sServer);
                     m_connectedServer = sServer;
                     break; // success
@@ -2370,11 +2371,11 @@ namespace StrategyRunner
         {
             try
             {
-                TELDAREL.enuNSError nsError = 0;
+                ObviRia.enuNSError nsError = 0;
                 // The types are matched exactly, so subclasses such as
                 // CommunicationObjectFaultedException or FaultException<T> do not count, except
                 // through IsNSError.
-                return TELDAREL.CNSException.IsNSError(exception, ref nsError) ||
+                return ObviRia.CNSException.IsNSError(exception, ref nsError) ||
                         exception.GetType() == typeof(System.ServiceModel.FaultException) ||
                         exception.GetType() == typeof(System.ServiceModel.CommunicationException) ||
                         exception.GetType() == typeof(TimeoutException) ||
@@ -2394,14 +2395,14 @@ namespace StrategyRunner
             try
             {
                 //Check if the problem is bad credentials
-                TELDAREL.enuNSError nsError = 0;
+                ObviRia.enuNSError nsError = 0;
                 string errorMessage = exception.Message.ToUpper();
-                if (TELDAREL.CNSException.IsNSError(exception, ref nsError) &&
-                    (nsError == TELDAREL.enuNSError.APP_ERR_INVALID_USER ||
-                    nsError == TELDAREL.enuNSError.APP_ERR_AUTHENTICATION_FAILED ||
-                    nsError == TELDAREL.enuNSError.APP_ERR_USER_DISABLED ||
-                    nsError == TELDAREL.enuNSError.APP_PRODUCT_INVALID_USER
-                    || nsError == TELDAREL.enuNSError.APP_ERR_NO_LOGIN_ENTITLEMENTS))
+                if (ObviRia.CNSException.IsNSError(exception, ref nsError) &&
+                    (nsError == ObviRia.enuNSError.enuInvalidUserPassword ||
+                    nsError == ObviRia.enuNSError.enuInvalidUserPassword ||
+                    nsError == ObviRia.enuNSError.enuAccessDenied ||
+                    nsError == ObviRia.enuNSError.enuInvalidUserPassword
+                    || nsError == ObviRia.enuNSError.enuNotEntitled))
                 {
                     return true;
                 }
