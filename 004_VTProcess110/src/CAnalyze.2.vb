@@ -10,7 +10,6 @@ Imports VelnoMex
 Imports VTVotingEngine110
 Imports VTPatternEngine110
 
-<ComClass("F4210F96-B74D-4E7A-AAFA-3C2A8F0AB2A9", "2F75F3D2-A3A9-4BD4-AC4E-E53288D465B2")> _
 Partial Public Class CAnalyze
     Implements ZenveLor.IAnalyze
     Implements ZenveLor.IOTDataNotify
@@ -35,7 +34,7 @@ Partial Public Class CAnalyze
         End Get
     End Property
     Public Function SetSetupData(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, _
-                    ByVal nCompression As Short, ByVal sSetupData As String) As Boolean Implements IAnalyze.SetSetupData
+                    ByVal nCompression As Short, ByVal sSetupData As String) As Boolean
         Dim sNativeInfo As String = String.Empty
         Try
             Dim oSetupData As CSetupData
@@ -59,7 +58,7 @@ Partial Public Class CAnalyze
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property MinPeriodicity() As ZenveLor.enuPeriodicity Implements ZenveLor.IAnalyze.MinPeriodicity
+    Public ReadOnly Property MinPeriodicity() As ZenveLor.enuPeriodicity
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -70,7 +69,7 @@ Partial Public Class CAnalyze
         End Get
     End Property
 
-    Public ReadOnly Property MinCompression() As Short Implements ZenveLor.IAnalyze.MinCompression
+    Public ReadOnly Property MinCompression() As Short
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -81,7 +80,7 @@ Partial Public Class CAnalyze
         End Get
     End Property
 
-    Public Property MarketDate() As Date Implements ZenveLor.IAnalyze.MarketDate
+    Public Property MarketDate() As Date
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -95,7 +94,7 @@ Partial Public Class CAnalyze
         End Set
     End Property
 
-    Public Function GetBacktestStartDate(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As DateTime Implements IAnalyze.GetBacktestStartDate
+    Public Function GetBacktestStartDate(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As DateTime
         Dim sNativeInfo As String = String.Empty
         Try
             Dim nPC As Integer = PCRecord(nPeriodicity, nCompression, False)
@@ -110,7 +109,7 @@ Partial Public Class CAnalyze
         End Try
     End Function
 
-    Public ReadOnly Property BacktestEndDate() As Date Implements ZenveLor.IAnalyze.BacktestEndDate
+    Public ReadOnly Property BacktestEndDate() As Date
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -122,7 +121,7 @@ Partial Public Class CAnalyze
     End Property
 
     Public ReadOnly Property ForwardTestStart(ByVal nPeriodicity As enuPeriodicity, ByVal _
-                                            nCompression As Short) As DateTime Implements ZenveLor.IAnalyze.ForwardTestStart
+                                            nCompression As Short) As DateTime
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -140,7 +139,7 @@ Partial Public Class CAnalyze
     End Property
 
     Public ReadOnly Property ForwardTestEnd(ByVal nPeriodicity As enuPeriodicity, ByVal _
-                                        nCompression As Short) As DateTime Implements ZenveLor.IAnalyze.ForwardTestEnd
+                                        nCompression As Short) As DateTime
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -154,7 +153,7 @@ Partial Public Class CAnalyze
             End Try
         End Get
     End Property
-    Public Sub AddReference(ByVal oNotify As IOTAnalyzeNotify) Implements ZenveLor.IAnalyze.AddReference
+    Public Sub AddReference(ByVal oNotify As IOTAnalyzeNotify)
 
         Dim sNativeInfo As String = String.Empty
         Try
@@ -168,7 +167,7 @@ Partial Public Class CAnalyze
         End Try
     End Sub
 
-    Public Sub FreeReference(ByVal oNotify As IOTAnalyzeNotify) Implements ZenveLor.IAnalyze.FreeReference
+    Public Sub FreeReference(ByVal oNotify As IOTAnalyzeNotify)
 
         Dim nID As Integer
         Dim sNativeInfo As String = String.Empty
@@ -186,7 +185,7 @@ Partial Public Class CAnalyze
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
-    Public ReadOnly Property ReferenceCount() As Integer Implements ZenveLor.IAnalyze.ReferenceCount
+    Public ReadOnly Property ReferenceCount() As Integer
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -199,7 +198,7 @@ Partial Public Class CAnalyze
         End Get
     End Property
 
-    Public Function DataObjectExists() As Boolean Implements ZenveLor.IAnalyze.DataObjectExists
+    Public Function DataObjectExists() As Boolean
         Dim sNativeInfo As String = String.Empty
         Try
             DataObjectExists = (moData IsNot Nothing)
@@ -208,7 +207,7 @@ Partial Public Class CAnalyze
         End Try
     End Function
 
-    Public Function ReleaseDataObject() As Boolean Implements ZenveLor.IAnalyze.ReleaseDataObject
+    Public Function ReleaseDataObject() As Boolean
         Dim sNativeInfo As String = String.Empty
         Try
             ReleaseDataObject = False
@@ -224,7 +223,7 @@ Partial Public Class CAnalyze
         End Try
     End Function
 
-    Public ReadOnly Property BacktestOutOfDate() As Boolean Implements ZenveLor.IAnalyze.BacktestOutOfDate
+    Public ReadOnly Property BacktestOutOfDate() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -235,7 +234,7 @@ Partial Public Class CAnalyze
         End Get
     End Property
 
-    Public Function NeedToTest() As Boolean Implements ZenveLor.IAnalyze.NeedToTest
+    Public Function NeedToTest() As Boolean
         Dim bNeedToTest As Boolean
         Dim dDate As DateTime
         Dim tSettings As TypeAnalyzeSettings
@@ -327,7 +326,7 @@ Partial Public Class CAnalyze
         End If
     End Sub
     Public Sub RunAnalysis(ByVal bForce As Boolean, ByVal bForceOptimize As Boolean, ByVal _
-                            nTrainingPass As enuNeuralNetworkPass, ByVal bCalcGroupStats As Boolean) Implements ZenveLor.IAnalyze.RunAnalysis
+                            nTrainingPass As enuNeuralNetworkPass, ByVal bCalcGroupStats As Boolean)
 
         Dim bDoIt As Boolean
         Dim sNativeInfo As String = String.Empty
@@ -367,7 +366,7 @@ Partial Public Class CAnalyze
     End Sub
 
     Public Sub RunAnalysisAsNeeded(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression _
-                                    As Short) Implements ZenveLor.IAnalyze.RunAnalysisAsNeeded
+                                    As Short)
         Dim sNativeInfo As String = String.Empty
         Dim oPeriod As CPeriod
         Dim tSettings As TypeAnalyzeSettings
@@ -431,7 +430,7 @@ Partial Public Class CAnalyze
         End Try
     End Sub
 
-    Public Sub RunIndicatorColumns(ByVal bForce As Boolean) Implements ZenveLor.IAnalyze.RunIndicatorColumns
+    Public Sub RunIndicatorColumns(ByVal bForce As Boolean)
 
         Dim sNativeInfo As String = String.Empty
         Dim nPC As Int32

@@ -12,7 +12,6 @@ Imports VTIndicators110
 #End Region
 
 
-<ComClass("F4210F96-B74D-4E7A-AAFA-3C2A8F0AB2A9", "2F75F3D2-A3A9-4BD4-AC4E-E53288D465B2")>
 Partial Public Class CAnalyze
     Implements IOTDataNotify, IAnalyze, IDisposable
 

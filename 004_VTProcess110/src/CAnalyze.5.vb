@@ -4,7 +4,6 @@ Option Explicit On
 Imports ZenveLor
 Imports VelnoMex
 
-<ComClass("F4210F96-B74D-4E7A-AAFA-3C2A8F0AB2A9", "2F75F3D2-A3A9-4BD4-AC4E-E53288D465B2")>
 Partial Public Class CAnalyze
     Implements IOTDataNotify
     Implements IAnalyze
@@ -324,7 +323,7 @@ Partial Public Class CAnalyze
     ''' is logged. Exceptions the filter rejects propagate to the caller.
     ''' </summary>
     Public Function PreviousSignal(ByVal nPeriodicity As enuPeriodicity, _
-                                   ByVal nCompression As Short) As Integer Implements IAnalyze.PreviousSignal
+                                   ByVal nCompression As Short) As Integer
         Dim sErrDat As String = String.Empty
         Try
             Dim lPtr As Integer
@@ -341,7 +340,7 @@ Partial Public Class CAnalyze
     End Function
 
     Public Function CurrentSignal(ByVal nPeriodicity As enuPeriodicity, _
-                                   ByVal nCompression As Short) As Integer Implements IAnalyze.CurrentSignal
+                                   ByVal nCompression As Short) As Integer
         Dim sErrDat As String = String.Empty
         Try
             Dim lPtr As Integer
@@ -359,7 +358,7 @@ Partial Public Class CAnalyze
 
 #Region "Notifications"
     'Start reacting to events
-    Private Sub OnNotifyChange(ByVal oData As CRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+    Private Sub OnNotifyChange(ByVal oData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
         ' Static means this flag lives for the instance across calls. A RecordAdd arriving while
         ' an earlier one is still analysing is dropped, not queued. RecordAddComplete has no such
         ' guard.

@@ -32,7 +32,6 @@ Imports VTGateway110
 Imports VTGraphs110
 Imports VTStrategyRunnerAPI110
 
-<Microsoft.VisualBasic.ComClass("F4210F96-B74D-4E7A-AAFA-3C2A8F0AB2A9", "2F75F3D2-A3A9-4BD4-AC4E-E53288D465B2")>
 Partial Public Class CAnalyze
   Implements ZenveLor.IOTDataNotify
   Implements ZenveLor.IAnalyze

@@ -22,7 +22,6 @@ Imports VTWeb110
 
 'Analyze a particular symbol.  This class will (maybe) call the Pattern Engine and/or the Strategy Voting Engine on the symbol to
 '    generate new analysis results.
-<ComClass("F4210F96-B74D-4E7A-AAFA-3C2A8F0AB2A9", "2F75F3D2-A3A9-4BD4-AC4E-E53288D465B2")> _
 Partial Public Class CAnalyze
     Implements IAnalyze
     Implements IDisposable

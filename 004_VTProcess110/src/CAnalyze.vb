@@ -102,7 +102,7 @@ Partial Public Class CAnalyze
                                     ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, ByRef lBarsInTrade As Integer,
                                     ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short,
                                     ByRef nSignalCurrentOP As Integer, ByRef nSignalPreviousOP As Integer, ByRef sStrategy As String,
-                                    ByRef nSignalEnumCurrent As ZenveLor.enuSignals, ByRef nSignalEnumPrevBar As ZenveLor.enuSignals)
+                                    ByRef nSignalEnumCurrent As ZenveLor.enuSignals, ByRef nSignalEnumPrevBar As ZenveLor.enuSignals) Implements IAnalyze.GetSignalInfo
         Dim sNativeInfo As String = String.Empty
         Try
 
@@ -320,7 +320,7 @@ Partial Public Class CAnalyze
         ' Dummy code to satisfy VB6 needs
     End Sub
 
-    Private Sub IOTDataNotify_NotifyChange(ByVal oData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+    Private Sub IOTDataNotify_NotifyChange(ByVal oData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
         ' Dummy code to satisfy VB6 needs
     End Sub
 #End Region
@@ -453,7 +453,7 @@ Partial Public Class CAnalyze
 #End Region
 
 #Region "DYNAMICTRENDDATA"
-    Public Property DirtyDynamicTrend(nPeriodicity As enuPeriodicity, nCompression As Short) As Boolean
+    Public Property DirtyDynamicTrend(nPeriodicity As enuPeriodicity, nCompression As Short) As Boolean Implements IAnalyze.DirtyDynamicTrend
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -495,7 +495,7 @@ Partial Public Class CAnalyze
         End Set
     End Property
 
-    Public ReadOnly Property DynamicTrendData(ByVal nPeriodicity As enuPeriodicity, nCompression As Short) As String
+    Public ReadOnly Property DynamicTrendData(ByVal nPeriodicity As enuPeriodicity, nCompression As Short) As String Implements IAnalyze.DynamicTrendData
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -550,7 +550,7 @@ Partial Public Class CAnalyze
 #End Region
 
 #Region "SETUPS"
-    Public Property DirtySetup(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, nCompression As Short) As Boolean
+    Public Property DirtySetup(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, nCompression As Short) As Boolean Implements IAnalyze.DirtySetup
         Get
             Dim sNativeInfo As String = String.Empty
             Try

@@ -8,8 +8,7 @@ Imports VelnoMex
 Imports VTGateway110
 Imports VTRTManager110
 
-<Microsoft.VisualBasic.ComClass("B3A6FA72-19D3-47EA-9229-8E1AF7AE13E1", "427015FC-E907-413A-8EB0-8FAE2363687C"), _
-System.Runtime.InteropServices.Guid("B3A6FA72-19D3-47EA-9229-8E1AF7AE13E1")> _
+<Microsoft.VisualBasic.ComClass("B3A6FA72-19D3-47EA-9229-8E1AF7AE13E1", "427015FC-E907-413A-8EB0-8FAE2363687C")> _
 Partial Public Class CAnalyzeServer
     Implements IOTAnalyzeNotify
 

@@ -28,7 +28,7 @@ Partial Public Class CDataServer
     ''' </summary>
     Private mbEMailSending As Boolean
 
-    Friend Property UIDetectorFeatureEnabled() As Boolean
+    Friend Property UIDetectorFeatureEnabled() As Boolean Implements IDataServer.UIDetectorFeatureEnabled
         Get
             Return moRTProvider.UIDetectorFeatureEnabled
         End Get
@@ -281,7 +281,7 @@ Partial Public Class CDataServer
     ''' Registered periods are matched by periodicity and compression. Any other combination gets a
     ''' new CPeriod that is not added to moPCS.
     ''' </summary>
-    Public ReadOnly Property Period(nPeriodicity As enuPeriodicity, nCompression As Short) As IPeriod
+    Public ReadOnly Property Period(nPeriodicity As enuPeriodicity, nCompression As Short) As IPeriod Implements IDataServer.Period
         Get
             Dim sProcess As String = String.Empty
             Try
@@ -382,7 +382,7 @@ Partial Public Class CDataServer
         End Try
     End Sub
 
-    Public Property Enabled() As Boolean
+    Public Property Enabled() As Boolean Implements IDataServer.Enabled
         Get
             Dim sProcess As String = String.Empty
             Try
@@ -502,7 +502,7 @@ Partial Public Class CDataServer
         End Set
     End Property
 
-    Public Property EOD() As Boolean
+    Public Property EOD() As Boolean Implements IDataServer.EOD
         Get
             Dim sProcess As String = String.Empty
             Try
@@ -1165,7 +1165,7 @@ Partial Public Class CDataServer
         End Try
     End Sub
 
-    Public ReadOnly Property IntradayDataFeed() As Boolean
+    Public ReadOnly Property IntradayDataFeed() As Boolean Implements IDataServer.IntradayDataFeed
         Get
             Dim sProcess As String = String.Empty
             Try

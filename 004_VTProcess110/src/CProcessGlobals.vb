@@ -14,8 +14,6 @@ Imports System.Runtime.InteropServices
 ''' COM-visible wrapper whose members all read and write process-wide module globals. Every instance
 ''' therefore shares the same state, and a set through one instance is seen through all others.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)>
-<Guid("09C3AE96-89CC-4EFA-9F38-096CE7A7BFCB")>
 <ComClass("09C3AE96-89CC-4EFA-9F38-096CE7A7BFCB", "0FCA1917-3D7B-4EDF-9BC4-2813A68F3290")>
 Public Class CProcessGlobals
     #Region " Class CProcessGlobals "

@@ -10,8 +10,7 @@ Imports VTStrategyRunnerAPI110
 
 #End Region
 
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> _
-Partial Public Class CRTData : Inherits IOTRTData : Implements IOTDataNotify
+Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
 
 #Region "Public Shared - Utlity Functions"
     Public Shared Sub MakeNoGapDPs(ByRef oDp As VTVotingEngine110.CDP, ByVal nNumRec As Integer, ByVal dStartDate As DateTime, ByVal dEndDate As DateTime)
@@ -477,9 +476,9 @@ Partial Public Class CRTData : Inherits IOTRTData : Implements IOTDataNotify
 
 #Region "IOTDataNotify Interface"
 
-    Private ReadOnly Property Name() As String Implements IOTDataNotify.Name
+    Private ReadOnly Property IOTDataNotify_Name() As String Implements IOTDataNotify.Name
         Get
-            Name = "CRTData: " & Me.msSymbol
+            IOTDataNotify_Name = "CRTData: " & Me.msSymbol
         End Get
     End Property
 

@@ -11,7 +11,6 @@ Imports QuariVex
 Imports VTGraphs110
 Imports VTWeb110.modMain
 
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> _
 Partial Public Class CRTData
     Implements ZenveLor.IOTRTData
     Implements ZenveLor.IOTDataNotify
@@ -144,7 +143,7 @@ HandleError:
     End Property
 
     '   Return number of references
-    Public ReadOnly Property ReferenceCount() As Integer
+    Public ReadOnly Property ReferenceCount() As Integer Implements IOTRTData.ReferenceCount
         Get
             SyncLock mcolNotify
                 ' Counts only data listeners; tick listeners are not included.
@@ -179,7 +178,7 @@ HandleError:
     End Function
 
     '   Have the data loads been completed?
-    Public ReadOnly Property DataLoadDone() As Boolean
+    Public ReadOnly Property DataLoadDone() As Boolean Implements IOTRTData.DataLoadDone
         Get
             On Error GoTo HandleError
 
@@ -213,7 +212,7 @@ HandleError:
     End Property
 
     '   Have the data loads been completed?  Periodicity centric version
-    Public ReadOnly Property DataLoadDonePC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property DataLoadDonePC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.DataLoadDonePC
         Get
             On Error GoTo HandleError
 
@@ -261,7 +260,7 @@ HandleError:
         End Get
     End Property
 
-    Public ReadOnly Property InitialDataLoaded() As Boolean
+    Public ReadOnly Property InitialDataLoaded() As Boolean Implements IOTRTData.InitialDataLoaded
         Get
             On Error GoTo HandleError
 
@@ -292,7 +291,7 @@ HandleError:
         End Get
     End Property
 
-    Public ReadOnly Property InitialDataLoadedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property InitialDataLoadedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.InitialDataLoadedPC
         Get
             On Error GoTo HandleError
 
@@ -318,7 +317,7 @@ HandleError:
     End Property
 
     '   Do I need to start a load?  (non-nt method)
-    Public ReadOnly Property DataOutdated() As Boolean
+    Public ReadOnly Property DataOutdated() As Boolean Implements IOTRTData.DataOutdated
         Get
             On Error GoTo HandleError
 
@@ -357,7 +356,7 @@ HandleError:
     End Property
 
     '   Do I need to start a load?  (non-nt method)
-    Public ReadOnly Property DataOutdatedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property DataOutdatedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.DataOutdatedPC
         Get
             On Error GoTo HandleError
 

@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor
 Imports VelnoMex
 
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> Partial Public Class CRTData
+Partial Public Class CRTData
 	Implements IOTRTData
 	Implements IOTDataNotify
 	
@@ -14,7 +14,7 @@ Imports VelnoMex
 	''' are no collections at all. The first collection still waiting ends the check early with
 	''' False.
 	''' </summary>
-	Public Function DataRequested() As Boolean Implements IOTRTData.DataRequested
+	Public Function DataRequested() As Boolean
 		Const sPROCEDURE As String = "CRTData.DataRequested"
 		
 		Dim i As Integer
@@ -41,7 +41,7 @@ Imports VelnoMex
 		
 	End Function
 	
-	Public Function DataRequestedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.DataRequestedPC
+	Public Function DataRequestedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
 		Const sPROCEDURE As String = "CRTData.DataRequestedPC"
 		
 		Dim sNativeErrDetail As String = ""
@@ -72,7 +72,7 @@ Imports VelnoMex
 	'-------------------------------------------------------------------------------------------
 	' GROUP MANAGMENT FUNCTIONS
 	'-------------------------------------------------------------------------------------------
-	Public Property Enabled() As Boolean Implements IOTRTData.Enabled
+	Public Property Enabled() As Boolean
 		Get
 			Const sPROCEDURE As String = "CRTData.Enabled"
 
@@ -94,7 +94,7 @@ Imports VelnoMex
 		End Set
 	End Property
 	
-	Public Sub AddSymbolToGroupVT(ByVal sSymbol As String, ByVal sDisplaySymbol As String, ByVal sBaseSymbol As String, ByVal sName As String, ByVal sCountry As String, ByVal sExchange As String, ByVal sGroup As String, ByVal nSymbolType As enuSymbolType) Implements IOTRTData.AddSymbolToGroupVT
+	Public Sub AddSymbolToGroupVT(ByVal sSymbol As String, ByVal sDisplaySymbol As String, ByVal sBaseSymbol As String, ByVal sName As String, ByVal sCountry As String, ByVal sExchange As String, ByVal sGroup As String, ByVal nSymbolType As enuSymbolType)
 		Const sPROCEDURE As String = "CRTData.AddSymbolToGroupVT"
 		
 		Dim oRTData As CRTData
@@ -128,7 +128,7 @@ Imports VelnoMex
 	''' Does nothing when the symbol is not in the group. Otherwise it frees the reference and then
 	''' rebuilds and re-notifies every timeframe.
 	''' </summary>
-	Public Sub RemoveSymbolFromGroupVT(ByVal oRTData As CRTData) Implements IOTRTData.RemoveSymbolFromGroupVT
+	Public Sub RemoveSymbolFromGroupVT(ByVal oRTData As CRTData)
 		Const sPROCEDURE As String = "CRTData.RemoveSymbolFromGroupVT"
 		
         Dim nPC As Integer
@@ -164,7 +164,7 @@ Imports VelnoMex
 
     End Sub
 	
-	Public Sub AddSymbolToGroup(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTRTData.AddSymbolToGroup
+	Public Sub AddSymbolToGroup(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
 		Const sPROCEDURE As String = "CRTData.AddSymbolToGroup"
 
 		Dim oRTData As CRTData
@@ -194,7 +194,7 @@ Imports VelnoMex
 	' DESCRIPTION:  This is similar to AddSymbolToGroup, except that it also expects
 	'               the symbol's weight coefficient for the Pair-Trader algorithm.
 	'------------------------------------------------------------------------------------
-    Public Sub AddSymbolToPairTrader(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal fWeight As Single) Implements IOTRTData.AddSymbolToPairTrader
+    Public Sub AddSymbolToPairTrader(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal fWeight As Single)
         Const sPROCEDURE As String = "CRTData.AddSymbolToPairTrader"
 
         Dim oRTData As CRTData
@@ -224,7 +224,7 @@ Imports VelnoMex
 	'
 	' DESCRIPTION:  frees references to symbols in the group.
 	'------------------------------------------------------------------------------------
-    Public Sub TerminateGroup() Implements IOTRTData.TerminateGroup
+    Public Sub TerminateGroup()
         Const sPROCEDURE As String = "CRTData.TerminateGroup"
 
         Dim oRTData As CRTData
@@ -315,7 +315,7 @@ Imports VelnoMex
 	' DESCRIPTION:  Removes the older bars of each periodic collection and notifies
 	'               the subscribers of each reduced collection.
 	'------------------------------------------------------------------------------------
-    Public Sub ReduceBars(ByVal bExcludeIntraday As Boolean, ByVal bNotifySubscribers As Boolean) Implements IOTRTData.ReduceBars
+    Public Sub ReduceBars(ByVal bExcludeIntraday As Boolean, ByVal bNotifySubscribers As Boolean)
         Const sPROCEDURE As String = "CRTData.ReduceBars"
 
         Dim bReduced As Boolean
@@ -400,7 +400,7 @@ Imports VelnoMex
 	'--------------------------------------------------------------------------------------------------------
 	' PERIODIC COLLECTION MANAGMENT FUNCTIONS
 	'--------------------------------------------------------------------------------------------------------
-	Public Sub AddPCToLoad(ByVal oPeriod As CPeriod) Implements IOTRTData.AddPCToLoad
+	Public Sub AddPCToLoad(ByVal oPeriod As CPeriod)
 		Const sPROCEDURE As String = "CRTData.AddPCToLoad"
 		
 		Dim sNativeErrDetail As String = ""
@@ -418,7 +418,7 @@ Imports VelnoMex
 		
 	End Sub
 	
-	Public Sub AddPCToLoad(ByVal oPeriod As CPeriod, ByVal bForceReload As Boolean) Implements IOTRTData.AddPCToLoad
+	Public Sub AddPCToLoad(ByVal oPeriod As CPeriod, ByVal bForceReload As Boolean)
 		Const sPROCEDURE As String = "CRTData.AddPCToLoad"
 		'DEFUNCT
 		Dim i As Integer
@@ -444,7 +444,7 @@ Imports VelnoMex
 	'------------------------------------------------------------------------------------------
 	' STATS Functions
 	'------------------------------------------------------------------------------------------
-	Public Function GetRTFieldDate(ByVal nFieldID As enuField) As Date Implements IOTRTData.GetRTFieldDate
+	Public Function GetRTFieldDate(ByVal nFieldID As enuField) As Date
 		Const sPROCEDURE As String = "CRTData.GetRTFieldDate"
 		
 		Dim sNativeErrDetail As String = ""
@@ -463,7 +463,7 @@ Imports VelnoMex
 		
 	End Function
 	
-	Public Function GetRTFieldString(ByVal nFieldID As enuField) As String Implements IOTRTData.GetRTFieldString
+	Public Function GetRTFieldString(ByVal nFieldID As enuField) As String
 		Const sPROCEDURE As String = "CRTData.GetRTFieldString"
 		
 		Dim sNativeErrDetail As String = ""
@@ -480,7 +480,7 @@ Imports VelnoMex
 		
 	End Function
 	
-	Public Function GetRTFieldDouble(ByVal nFieldID As enuField) As Double Implements IOTRTData.GetRTFieldDouble
+	Public Function GetRTFieldDouble(ByVal nFieldID As enuField) As Double
 		Const sPROCEDURE As String = "CRTData.GetRTFieldDouble"
 		
 		Dim sNativeErrDetail As String = ""
@@ -497,7 +497,7 @@ Imports VelnoMex
 		
 	End Function
 	
-	Public Function GetRTStat(ByVal nFieldID As enuField) As String Implements IOTRTData.GetRTStat
+	Public Function GetRTStat(ByVal nFieldID As enuField) As String
 		Const sPROCEDURE As String = "CRTData.GetRTStat"
 		
 		Dim sNativeErrDetail As String = ""
@@ -517,7 +517,7 @@ Imports VelnoMex
 	'------------------------------------------------------------------------------------------
 	' REFRESH DATA INTERFACE
 	'------------------------------------------------------------------------------------------
-    Public Sub RemoveTimeframe(oPeriod As CPeriod) Implements IOTRTData.RemoveTimeframe
+    Public Sub RemoveTimeframe(oPeriod As CPeriod)
         Const sPROCEDURE As String = "CRTData.RemoveTimeframe"
 
         Dim i As Integer, j As Integer
@@ -595,7 +595,7 @@ Imports VelnoMex
 
     End Function
 
-    Public Sub RemoveFieldInterest(ByVal lHandle As Integer) Implements IOTRTData.RemoveFieldInterest
+    Public Sub RemoveFieldInterest(ByVal lHandle As Integer)
         Const sPROCEDURE As String = "CRTData.RemoveFieldInterest"
 
         Dim sNativeErrDetail As String = ""

@@ -16,12 +16,12 @@ Imports ZenveLor.modLocalize
 Imports ZenveLor
 Imports VTVotingEngine110.modOrderTicket
 Imports VTExchangeMgr110
-<Microsoft.VisualBasic.ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf for strategies over gateway
+Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf for strategies over gateway
     Implements IOTRTData, IOTDataNotify
 
 #Region "Public Methods"
 
-    Public Sub StartRT(ByVal bRequestData As Boolean) Implements IOTRTData.StartRT
+    Public Sub StartRT(ByVal bRequestData As Boolean)
 
         Dim sExcInfo As String = String.Empty
         Dim eSTP As enuSymbolTestPriority
@@ -73,7 +73,7 @@ Imports VTExchangeMgr110
     ''' get bars for both DPs
     ''' </summary>
     ''' <remarks></remarks>
-    Public Sub RequestMissingData(ByVal bForce As Boolean) Implements IOTRTData.RequestMissingData
+    Public Sub RequestMissingData(ByVal bForce As Boolean)
 
         Dim sExcInfo As String = String.Empty
 
@@ -96,7 +96,7 @@ Imports VTExchangeMgr110
 
     End Sub
 
-    Public Sub RequestAllMissingData(ByVal bWaitComplete As Boolean, ByVal nTimeout As Integer, ByVal bDaily As Boolean, ByVal bIntraday As Boolean) Implements _CRTData.RequestAllMissingData, IOTRTData.RequestAllMissingData
+    Public Sub RequestAllMissingData(ByVal bWaitComplete As Boolean, ByVal nTimeout As Integer, ByVal bDaily As Boolean, ByVal bIntraday As Boolean) Implements IOTRTData.RequestAllMissingData
         'called after IOTMain.DoDataRequest()
         Dim nStartTime As Date
         Dim bEnabledPrev As Boolean

@@ -14,7 +14,6 @@ Imports ZenveLor.modConstants
 
 #End Region 'imports
 
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> _
 Partial Public Class CRTData
     Implements IOTRTData
     Implements IOTDataNotify
@@ -228,7 +227,7 @@ Partial Public Class CRTData
 
 #Region "Events"
 
-    Public Sub OnSymbolError(nErrCode As enuErrorCode) Implements IOTDataNotify.OnSymbolError
+    Public Sub OnSymbolError(nErrCode As enuErrorCode)
         Dim nPC As Integer
         Dim oNotifier As IOTDataNotify
         Dim sOSTracerMessage As String = String.Empty
@@ -274,7 +273,7 @@ Partial Public Class CRTData
     End Sub
 
     <CLSCompliant(False)> _
-    Public Sub OnMultiFieldChange(lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange) Implements IOTDataNotify.OnMultiFieldChange
+    Public Sub OnMultiFieldChange(lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange)
         '******************************************************
         'This routine is only a bridge between the messages from CTool
         'and the tick notification intra this class to the IOTDataNotifyTicks object
@@ -323,7 +322,7 @@ Partial Public Class CRTData
 
     End Sub
 
-    Public Sub OnFieldChange(nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, bCorrection As Boolean) Implements IOTDataNotify.OnFieldChange
+    Public Sub OnFieldChange(nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, bCorrection As Boolean)
         '******************************************************
         'This routine is only a bridge between the messages from CTool
         'and the tick notification intra this class to the IOTDataNotifyTicks object
@@ -360,7 +359,7 @@ Partial Public Class CRTData
 
     End Sub
 
-    Public Sub OnDataChange(nPeriodicity As enuPeriodicity, nCompression As Short, nNumRecs As Integer, ByRef adDateTime() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, bEndOfData As Boolean, bCorrection As Boolean) Implements IOTDataNotify.OnDataChange
+    Public Sub OnDataChange(nPeriodicity As enuPeriodicity, nCompression As Short, nNumRecs As Integer, ByRef adDateTime() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, bEndOfData As Boolean, bCorrection As Boolean)
         Dim nIdx As Integer
         Dim nEquityType As Integer
         Dim nBasePeriodicity As enuPeriodicity

@@ -8,9 +8,6 @@ Imports QuariVex
 Imports VTVotingEngine110
 Imports VTRTManager110
 
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
-<Microsoft.VisualBasic.ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> _
-<System.Runtime.InteropServices.Guid("4A059A47-BC92-45B1-A823-32B8896B882B")> _
 Partial Public Class CRTData
     Implements IOTRTData, IOTDataNotify
     Private Function ProcessTicks(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean, ByVal bLastTick As Boolean, ByRef nNumTrades As Integer, ByRef afLast() As Single, ByRef adTimes() As Date) As Boolean

@@ -52,8 +52,6 @@ Imports VTVotingEngine110.modStrategyBacktester
 ''' <summary>
 ''' Realtime data object managed by CDataServer
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None)> _
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")> _
 Partial Public Class CRTData
   Implements ZenveLor.IOTRTData, ZenveLor.IOTDataNotify
 

@@ -7,7 +7,6 @@ Imports VTStrategyRunnerAPI110
 Imports VTRTManager110
 Imports System.Runtime.InteropServices
 
-<ComClass("4A059A47-BC92-45B1-A823-32B8896B882B", "BDF389C4-1D39-4583-86B0-A8D8BE4AD8DF")>
 Partial Public Class CRTData
     Implements _
         IOTRTData, _

@@ -149,7 +149,7 @@ Imports ZenveLor.modNotify
     End Set
   End Property
 
-  Public Property ExchangeAll() As String
+  Public Property ExchangeAll() As String Implements IOTRTData.ExchangeAll
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -310,7 +310,7 @@ Imports ZenveLor.modNotify
     End Set
   End Property
 
-  Public ReadOnly Property IsGroupSymbol() As Boolean Implements IOTRTData.IsGroupSymbol
+  Public ReadOnly Property IsGroupSymbol() As Boolean
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -447,7 +447,7 @@ Imports ZenveLor.modNotify
   End Property
 
   ' Make TradePeriod a read only property.
-  Public ReadOnly Property TP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements IOTRTData.TP
+  Public ReadOnly Property TP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC Implements IOTRTData.TradePeriodPC
     Get
       Dim sNativeInfo As String = String.Empty
       Dim nCount As Integer
@@ -503,7 +503,7 @@ Imports ZenveLor.modNotify
   End Property
 
   ' Property indicates if we are streaming data.
-  Public ReadOnly Property StreamingData() As Boolean
+  Public ReadOnly Property StreamingData() As Boolean Implements IOTRTData.StreamingData
     Get
       Dim sNativeInfo As String = String.Empty
       Try
@@ -519,7 +519,7 @@ Imports ZenveLor.modNotify
   End Property
 
   ' This is a read only property.
-  Public ReadOnly Property DPObject(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements IOTRTData.DPObject
+  Public ReadOnly Property DPObject(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements IOTRTData.DP
     Get
       Dim sNativeInfo As String = String.Empty
       Dim nIndex As Integer

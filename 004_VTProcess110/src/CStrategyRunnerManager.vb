@@ -319,7 +319,7 @@ Public Class CStrategyRunnerManager
     End Sub
 
     ' Return 0 if we don't have any strategy info
-    Public Function GetStrategyInfo(ByVal nStrategyId As Integer, ByRef tStrategyInfo As TypeStrategyRecord) As Boolean
+    Public Function GetStrategyInfo(ByVal nStrategyId As Integer, ByRef tStrategyInfo As TypeStrategyRecord) As Boolean Implements IStrategyRunnerManager.GetStrategyInfo
         Dim sStack As String
         sStack = ""
         Try
@@ -359,7 +359,7 @@ Public Class CStrategyRunnerManager
     End Function
 
     ' Return 0 if we don't have any strategy info
-    Public Function GetStrategiesInfo(ByRef atStrategies() As TypeStrategyRecord) As Integer
+    Public Function GetStrategiesInfo(ByRef atStrategies() As TypeStrategyRecord) As Integer Implements IStrategyRunnerManager.GetStrategiesInfo
         Dim sStack As String
         sStack = ""
         Try
@@ -429,7 +429,7 @@ Public Class CStrategyRunnerManager
     ''' Returns True only when the server reports data newer than dLastUpdated. On False the
     ''' ByRef outputs are left unchanged.
     ''' </summary>
-    Public Function UpdateSignals(ByVal sStrategy As String, ByVal dLastUpdated As System.DateTime, ByRef dNewSignalsLastUpdated As System.DateTime, ByRef atSymbols() As tSymbol, ByRef anSignals() As Integer, ByRef nNumSignals As Integer) As Boolean
+    Public Function UpdateSignals(ByVal sStrategy As String, ByVal dLastUpdated As System.DateTime, ByRef dNewSignalsLastUpdated As System.DateTime, ByRef atSymbols() As tSymbol, ByRef anSignals() As Integer, ByRef nNumSignals As Integer) As Boolean Implements IStrategyRunnerManager.UpdateSignals
         Dim sStack As String
         Dim bStrategyHasNewData As Boolean
         sStack = ""
@@ -468,7 +468,7 @@ Public Class CStrategyRunnerManager
     End Function
 
     ' Return 0 if we don't have any new data
-    Public Function GetSignals(ByVal sStrategy As String, ByRef atSymbols() As tSymbol, ByRef anSignals() As Integer, ByRef dSignalsDate As System.DateTime) As Integer
+    Public Function GetSignals(ByVal sStrategy As String, ByRef atSymbols() As tSymbol, ByRef anSignals() As Integer, ByRef dSignalsDate As System.DateTime) As Integer Implements IStrategyRunnerManager.GetSignals
         Dim sStack As String
         sStack = ""
         Try

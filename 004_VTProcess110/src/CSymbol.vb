@@ -11,9 +11,7 @@ Imports VTIndicators110
 
 #End Region ' IMPORTS
 
-<System.Runtime.InteropServices.Guid("B722EC2B-ABC6-444F-B267-4925BEE4C692"), _
-Microsoft.VisualBasic.ComClass("B722EC2B-ABC6-444F-B267-4925BEE4C692", "D80586C1-B75A-45C8-B492-FFD2FCD6DB57"), _
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+<Microsoft.VisualBasic.ComClass("B722EC2B-ABC6-444F-B267-4925BEE4C692", "D80586C1-B75A-45C8-B492-FFD2FCD6DB57")> _
 Partial Public Class CSymbol
     Implements INSSymbol, IDisposable
 
@@ -2452,7 +2450,7 @@ Partial Public Class CSymbol
         End Get
     End Property
 
-    Public ReadOnly Property InConfirmList() As Boolean Implements INSSymbol.InConfirmList
+    Public ReadOnly Property InConfirmList() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -2464,7 +2462,7 @@ Partial Public Class CSymbol
         End Get
     End Property
 
-    Public ReadOnly Property InDatabase() As Boolean Implements INSSymbol.InDatabase
+    Public ReadOnly Property InDatabase() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -2476,7 +2474,7 @@ Partial Public Class CSymbol
         End Get
     End Property
 
-    Public ReadOnly Property InJoined() As Boolean Implements INSSymbol.InJoined
+    Public ReadOnly Property InJoined() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -2488,7 +2486,7 @@ Partial Public Class CSymbol
         End Get
     End Property
 
-    Public ReadOnly Property InPaths() As Boolean Implements INSSymbol.InPaths
+    Public ReadOnly Property InPaths() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
 
@@ -2500,7 +2498,7 @@ Partial Public Class CSymbol
         End Get
     End Property
 
-    Public ReadOnly Property SymTable() As String Implements INSSymbol.SymTable
+    Public ReadOnly Property SymTable() As String
         Get
             Dim sNativeInfo As String = String.Empty
 

@@ -1153,7 +1153,7 @@ Partial Public Class CBlockFilter
                         sForm = "Assistant for " & sName
                         sParameter = TL("This filter does not have any parameters.")
                     End If
-                    oAssistant = New FrmSystemAssistant(sForm, Nothing, sFilterName, "", "", sParameter, "", False, enuSystemClass.enuFilter)
+                    oAssistant = New FrmSystemAssistant(sForm, Nothing, sFilterName, "", "", sParameter, "", False, enuSystemClass.enuSystemClassOscillator)
                     oAssistant.ShowDialog()
                     Return
                 End If

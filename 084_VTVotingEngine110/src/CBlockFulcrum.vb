@@ -1190,7 +1190,7 @@ Partial Public Class CBlockFulcrum
     Try
       Dim oDlg As FrmSystemAssistant
 
-      oDlg = New FrmSystemAssistant("Assistant for " & msUniqueID, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.scTradePlan)
+      oDlg = New FrmSystemAssistant("Assistant for " & msUniqueID, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.enuSystemClassOscillator)
       oDlg.ShowDialog()
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)

@@ -389,7 +389,7 @@ Partial Public Class CBlockScoring
         If moLongNN.Dynamic = False Then Return
         If mdTrainDateStart >= mdTrainDateEnd Then Return
         Dim dtTradeDate As Date = mdTrainDateStart
-        Dim dtLastTrade As Date = oDP.get_TradePeriod(oDP.Periodicity, oDP.Compression).NextTradeDate(oDP.Date(oDP.NumRec - 1))
+        Dim dtLastTrade As Date = oDP.TradePeriod(oDP.Periodicity, oDP.Compression).NextTradeDate(oDP.Date(oDP.NumRec - 1))
 
         'Don't regenerate the cluster boundaries, if not necessary
         If matNN Is Nothing OrElse matNN.Length = 0 OrElse matNN(0).StartDataCollection = Nothing Then
@@ -405,7 +405,7 @@ Partial Public Class CBlockScoring
 
         Do While dtTradeDate < dtLastTrade
 
-            dtNewTradeDate = oDP.get_TradePeriod(oDP.Periodicity, oDP.Compression).NextTradeDate(dtTradeDate)
+            dtNewTradeDate = oDP.TradePeriod(oDP.Periodicity, oDP.Compression).NextTradeDate(dtTradeDate)
             Select Case moLongNN.DynamicStep
                 Case CNeuralNetwork.enuDynamicStepType.enuDaily
                     bCalc = (dtTradeDate.DayOfYear <> dtNewTradeDate.DayOfYear)

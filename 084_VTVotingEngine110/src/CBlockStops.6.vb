@@ -75,7 +75,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .sExchange = oDP.PairDP1.Exchange
           .nSymbolType = oDP.PairDP1.SymbolType
           .fQuantity = CType(IIf(oOrder.bLong, 1, -1), Single)
-          .nTBO = oDP.TBO(oOrder.nEntryRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nEntryRec)
           .dDate = oOrder.dEntryDate
           .fPrice = oOrder.fEntryPairPrice1
           .dMargin = oDP.PairDP1.ProfitData.Margin
@@ -98,7 +98,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           ' at the signal entry bar and rounded to 2 places. A long order with weight 1.234 gives
           ' -1.23.
           .fQuantity = Math.Round(CType(IIf(oOrder.bLong, -1, 1), Single) * Math.Abs(oDP.PairWeight2(oOrder.nSigEntryRec)), 2)
-          .nTBO = oDP.TBO(oOrder.nEntryRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nEntryRec)
           .dDate = oOrder.dEntryDate
           .fPrice = oOrder.fEntryPairPrice2
           .dMargin = oDP.PairDP2.ProfitData.Margin
@@ -125,7 +125,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           ' The exit quantity is the negated entry quantity, so the exit closes exactly what the
           ' entry opened.
           .fQuantity = (-1 * oOrder.aoOrderTradePlan(0).fQuantity)
-          .nTBO = oDP.TBO(oOrder.nExitRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nExitRec)
           .dDate = oOrder.dExitDate
           .fPrice = oOrder.fExitPairPrice1
           .dMargin = oDP.PairDP1.ProfitData.Margin
@@ -154,7 +154,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .sExchange = oDP.PairDP2.Exchange
           .nSymbolType = oDP.PairDP2.SymbolType
           .fQuantity = (-1 * oOrder.aoOrderTradePlan(1).fQuantity)
-          .nTBO = oDP.TBO(oOrder.nExitRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nExitRec)
           .dDate = oOrder.dExitDate
           .fPrice = oOrder.fExitPairPrice2
           .dMargin = oDP.PairDP2.ProfitData.Margin
@@ -229,7 +229,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .sExchange = oDP.Exchange
           .nSymbolType = oDP.SymbolType
           .fQuantity = CType(IIf(oOrder.bLong, 1, -1), Single)
-          .nTBO = oDP.TBO(oOrder.nEntryRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nEntryRec)
           .dDate = oOrder.dEntryDate
           .fPrice = oOrder.fEntryValue
           ' The order's own margin and entry exchange rate are set before Margin is read. The exit
@@ -250,7 +250,7 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
           .sExchange = oDP.Exchange
           .nSymbolType = oDP.SymbolType
           .fQuantity = (-1 * oOrder.aoOrderTradePlan(0).fQuantity)
-          .nTBO = oDP.TBO(oOrder.nExitRec)
+          .nTBO = CType(oDP, COTDPBase).TBO(oOrder.nExitRec)
           .dDate = oOrder.dExitDate
           .fPrice = oOrder.fExitValue
           .fExchangeRate = oOrder.fExitExchangeRate

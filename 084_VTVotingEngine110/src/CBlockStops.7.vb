@@ -216,7 +216,7 @@ Partial Public Class CBlockStops
                        "Max Loss".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(1), String) & Constants.vbNewLine & _
                        "Time Limit".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(2), String) & Constants.vbNewLine
             End If
-            frm = New FrmSystemAssistant(sName, Nothing, sUniqueID, "", "", sExitParamText, "", False, enuSystemClass.enuBlocks)
+            frm = New FrmSystemAssistant(sName, Nothing, sUniqueID, "", "", sExitParamText, "", False, enuSystemClass.enuSystemClassOscillator)
             frm.ShowDialog()
 
         Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFn)

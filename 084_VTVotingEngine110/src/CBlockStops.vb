@@ -41,6 +41,13 @@ Partial Public Class CBlockStops
     ''' </summary>
     Public Sub New()
         moVote = New CBlockVoting
+        mcolStops = New SortedList
+        mbCacheExits = gbCacheExits
+        mbMechanicalExits = True
+        ResetCachedStops()
+        InitDefaultEntryExecution()
+        InitDefaultExitExecution()
+        InitDefaultReEntryExecution()
     End Sub
 
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)

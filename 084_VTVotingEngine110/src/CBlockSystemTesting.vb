@@ -1686,7 +1686,7 @@ Imports ZenveLor.modMain
                     UpdateSystems = True
                     sMsg = TL("Mismatch between number of parameters (%1) in table, and in the system (%2). Re-adding parameters for: %3", _
                                 nNumParam, oSystem.NumParameters, sName)
-                    Log(sMsg)
+                    modOTError.Log(sMsg)
                     Call AddSystemParameters(oConnection, oSystem, sName)
                 End If
             End If

@@ -301,7 +301,7 @@ Partial Public Class CBlockTradePlans
 
             Dim sAssistantTitle As String = "Assistant for " & msUniqueID
 
-            frmSystem = New FrmSystemAssistant(sAssistantTitle, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.TradePlans)
+            frmSystem = New FrmSystemAssistant(sAssistantTitle, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.enuSystemClassOscillator)
 
             frmSystem.ShowDialog()
 

@@ -378,7 +378,7 @@ Partial Public Class CBlockTradePlans
             ' "Trend".
             Me.msStrategyDisplayName = Path.GetFileNameWithoutExtension(msStrategyPath)
 
-            modMain.goProcess.ProcessMajor = TL("Loading: %1: %2", Me.msStrategyDisplayName, msUniqueID)
+            ZenveLor.modMain.goProcess.ProcessMajor = TL("Loading: %1: %2", Me.msStrategyDisplayName, msUniqueID)
 
             oIni = New CIni(msStrategyPath, msUniqueID, sStrategyPassWord, oDB)
 
@@ -441,7 +441,7 @@ Partial Public Class CBlockTradePlans
             Dim oConn As CADOConnection = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             Dim oIni As CIni = New CIni(sPath, Me.msUniqueID)
 
-            modMain.goProcess.ProcessMajor = TL("Saving: %1: %2", Path.GetFileNameWithoutExtension(sPath), msUniqueID)
+            ZenveLor.modMain.goProcess.ProcessMajor = TL("Saving: %1: %2", Path.GetFileNameWithoutExtension(sPath), msUniqueID)
 
             'Update date now...
             If Me.mbDirty Then mdSettingsDate = Now()

@@ -536,11 +536,11 @@ Partial Public Class CDP
 
             ' Any other BadTicksFilter value leaves the bars unchanged.
             Select Case goGlobals.BadTicksFilter
-                Case enuBadTicksFilter.OldDefaultNoPriceData
+                Case enuBadTicksFilter.enuDefault
                     Call FilterDataDefault(lStartRec, False)
-                Case enuBadTicksFilter.OldDefaultNoPriceDataVT
+                Case enuBadTicksFilter.enuVT7
                     Call FilterDataDefault(lStartRec, True)
-                Case enuBadTicksFilter.OT2008
+                Case enuBadTicksFilter.enuOT2008
                     Call FilterDataOT2008(lStartRec)
             End Select
 

@@ -414,7 +414,7 @@ Partial Public Class CDP
             Try
                 ' The default ATR always uses 14 periods; ATREx takes the period count as a
                 ' parameter. The data lock is not taken here.
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CATRCalc).SingleData(0, nRec)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CCalculationsBase).SingleData(0, nRec)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
@@ -426,7 +426,7 @@ Partial Public Class CDP
             Dim sTrace As String = String.Empty
 
             Try
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CATRCalc).ArraySingleData(0)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {14}), CCalculationsBase).ArraySingleData(0)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
@@ -441,7 +441,7 @@ Partial Public Class CDP
             Dim sTrace As String = String.Empty
 
             Try
-                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {lPeriods}), CATRCalc).SingleData(0, nRec)
+                Return DirectCast(GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermNone, New Single() {lPeriods}), CCalculationsBase).SingleData(0, nRec)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try

@@ -1332,7 +1332,7 @@ Public Class CStrategyMain
                     Exit Sub
                 End If
 
-            ElseIf (nButton = 1 And nShift = vbShiftMask) Then
+            ElseIf (nButton = 1 And nShift = 1) Then
                 ' Shift + left button click over block
                 If sBlockID <> "" Then
                     oBlock = moTree.GetStrategies()(sBlockID)

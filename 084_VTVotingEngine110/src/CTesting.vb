@@ -145,22 +145,22 @@ Public Class CTesting
             End If
 
             ' If we need to load an object from a settings file, we need to give it the OTD to load.
-            dTimer = Timer()
+            dTimer = DateAndTime.Timer
             oStrat.LoadSettings(sPath, sPath, AppPath() & "\Results\default.otr", "")
 
-            modOTError.Log("Load (new): " & sStratName & vbTab & ": " & Format(Timer() - dTimer, "0.000"))
+            modOTError.Log("Load (new): " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dTimer, "0.000"))
 
          Next oStrat
 
          modOTError.Log("")
          For Each oStrat In colStrategies.Values
             sStratName = oStrat.GetType.ToString
-            dTimer = Timer()
+            dTimer = DateAndTime.Timer
 
             ' Save type settings
             oStrat.SaveSettings(sPath, False)
 
-            modOTError.Log("Save: " & sStratName & vbTab & ": " & Format(Timer() - dTimer, "0.000"))
+            modOTError.Log("Save: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dTimer, "0.000"))
 
             If TypeOf oStrat Is IDisposable Then
                CType(oStrat, IDisposable).Dispose()
@@ -171,22 +171,22 @@ Public Class CTesting
          modOTError.Log("")
          For Each oStrat In colStrategies.Values
             sStratName = oStrat.GetType.ToString
-            dTimer = Timer()
+            dTimer = DateAndTime.Timer
 
             ' If we need to load an object from a settings file, we need to give it the OTD to load.
             oStrat.LoadSettings(sPath, sPath, AppPath() & "\Results\default.otr", "")
 
-            modOTError.Log("Load: " & sStratName & vbTab & ": " & Format(Timer() - dTimer, "0.000"))
+            modOTError.Log("Load: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dTimer, "0.000"))
 
          Next oStrat
 
          modOTError.Log("")
          For Each oStrat In colStrategies.Values
             sStratName = oStrat.GetType.ToString
-            dTimer = Timer()
+            dTimer = DateAndTime.Timer
             oStrat.DeleteSettings(sPath)
 
-            modOTError.Log("Delete: " & sStratName & vbTab & ": " & Format(Timer() - dTimer, "0.000"))
+            modOTError.Log("Delete: " & sStratName & vbTab & ": " & Format(DateAndTime.Timer - dTimer, "0.000"))
 
             If TypeOf oStrat Is IDisposable Then
                CType(oStrat, IDisposable).Dispose()
@@ -212,9 +212,9 @@ Public Class CTesting
       Dim oStrat As ZenveLor.CStrategyBlockBase
       Dim sStrategyType As String
       For Each sStrategyType In modSDK.gcolAllStrategyBlocks.Values
-         dTimer = Timer()
+         dTimer = DateAndTime.Timer
          oStrat = CVotingEngineLib.CreateStrategyBlock(sStrategyType)
-         modOTError.Log("Creation: " & sStrategyType & vbTab & ": " & Format(Timer() - dTimer, "0.000"))
+         modOTError.Log("Creation: " & sStrategyType & vbTab & ": " & Format(DateAndTime.Timer - dTimer, "0.000"))
 
          If Not TypeOf oStrat Is CStrategyMain AndAlso Not TypeOf oStrat Is CStrategyManager Then
             colStrategies.Add(oStrat.Name, oStrat)
@@ -1979,7 +1979,7 @@ Public Class CTesting
          oSignals = New CSignals
          oSystem.CreateSignals(nStartSig, nEndSig, oDPTest, oSignals, goIndiLib)
 
-         If oSignals.LastSignal <> enuSignals.enuSignalsShort OrElse CType(oSignals, CSignals).ArrSignals(0) <> enuSignals.enuSignalsLong OrElse CType(oSignals, CSignals).NumberOfSignals <> oDPTest.NumRec - 1 Then
+         If CType(oSignals, CSignals).LastSignal <> enuSignals.enuSignalsShort OrElse CType(oSignals, CSignals).ArrSignals(0) <> enuSignals.enuSignalsLong OrElse CType(oSignals, CSignals).NumberOfSignals <> oDPTest.NumRec - 1 Then
             lNumFailed += 1
             Log("TestVBASystem ( " & sProgID & "): Last signal changed for VBA system!")
             If bErrorOnFailure Then

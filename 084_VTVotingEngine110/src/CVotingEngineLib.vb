@@ -336,7 +336,7 @@ Public Class CVotingEngineLib
             ThreadPool.QueueUserWorkItem(AddressOf InitVotingEngineDoIt)
 
             With gtsOptimize
-                sError = .TraceError
+                sError = CStr(.TraceError)
             End With
 
             moBaseLib.InitSDK(AddressOf CreatePlottableObject, AddressOf LoadPlottableStrategyBlock)
@@ -377,6 +377,17 @@ Public Class CVotingEngineLib
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sHandledException, False)
         End Try
     End Function
+
+    ''' <summary>
+    ''' Compiles the user's scripts (indicators, systems, stops, filters, measurements) before
+    ''' they are added to the lists; the errors go to the log.
+    ''' </summary>
+    Private Sub Compile()
+        Dim sErrors As String = String.Empty
+        If Not CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileAll, String.Empty, False, False, True, False, Date.MinValue, sErrors) AndAlso Len(sErrors) > 0 Then
+            Log(sErrors)
+        End If
+    End Sub
 
     Private Sub InitVotingEngineDoIt(ByVal oState As Object)
         Dim sAppPath As String

@@ -59,7 +59,7 @@ Friend Class ctlBlockConfirmation
                 sFieldRow(2) = "ConfirmMethod"
                 ' Unlike the text fields, the method field passes True with 0, 2, 1, while the
                 ' others pass False with zeros. The selection itself never changes in this mode.
-                Call mdelAddParam(sFieldRow, gnSPIN_BUTTON_FT, True, 0, 2, 1)
+                Call mdelAddParam(sFieldRow, enuFieldType.enuFieldTypeLong, True, 0, 2, 1)
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSTACK)
@@ -80,7 +80,7 @@ Friend Class ctlBlockConfirmation
                 sFieldRow(0) = vbNullString
                 sFieldRow(1) = vbNullString
                 sFieldRow(2) = "ToleranceBefore"
-                Call mdelAddParam(sFieldRow, gnSPIN_BUTTON_FT, False, 0, 0, 0)
+                Call mdelAddParam(sFieldRow, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSTACK)
@@ -101,7 +101,7 @@ Friend Class ctlBlockConfirmation
                 sFieldRow(0) = vbNullString
                 sFieldRow(1) = vbNullString
                 sFieldRow(2) = "ToleranceAfter"
-                Call mdelAddParam(sFieldRow, gnSPIN_BUTTON_FT, False, 0, 0, 0)
+                Call mdelAddParam(sFieldRow, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSTACK)
@@ -122,7 +122,7 @@ Friend Class ctlBlockConfirmation
                 sFieldRow(0) = vbNullString
                 sFieldRow(1) = vbNullString
                 sFieldRow(2) = "ConfirmPct"
-                Call mdelAddParam(sFieldRow, gnSLIDER_FT, False, 0, 0, 0)
+                Call mdelAddParam(sFieldRow, enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSTACK)

@@ -113,7 +113,7 @@ Friend Class ctlBlockVoting
             Else
                 ' In delegate mode a click registers the VoteMethod parameter instead of changing
                 ' the selection. The checked button therefore stays whatever Initialize set.
-                mdelAddParam(New String() {Nothing, Nothing, "VoteMethod"}, TYPE_ENUM, True, 0, 4, 1)
+                mdelAddParam(New String() {Nothing, Nothing, "VoteMethod"}, enuFieldType.enuFieldTypeLong, True, 0, 4, 1)
 
             End If
 
@@ -139,7 +139,7 @@ Friend Class ctlBlockVoting
                 optNeither.Checked = sender Is optNeither
                 optAtLeast.Checked = sender Is optAtLeast
             Else
-                mdelAddParam(New String() {Nothing, Nothing, "ConflictResolution"}, TYPE_ENUM, True, 0, 2, 1)
+                mdelAddParam(New String() {Nothing, Nothing, "ConflictResolution"}, enuFieldType.enuFieldTypeLong, True, 0, 2, 1)
 
             End If
 
@@ -174,7 +174,7 @@ Friend Class ctlBlockVoting
         Try
             ' Registers Tolerance only in delegate mode. In normal mode the click does nothing
             ' extra and the box is edited as usual.
-            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "Tolerance"}, TYPE_LONG, False, 0, 10, 1)
+            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "Tolerance"}, enuFieldType.enuFieldTypeLong, False, 0, 10, 1)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
@@ -191,7 +191,7 @@ Friend Class ctlBlockVoting
         Try
             ' The percentage fields are registered on the 0 to 100 scale shown in the box, not on
             ' the 0 to 1 fraction that GetValues returns.
-            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "VotePct"}, TYPE_LONG, False, 0, 100, 10)
+            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "VotePct"}, enuFieldType.enuFieldTypeLong, False, 0, 100, 10)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
@@ -206,7 +206,7 @@ Friend Class ctlBlockVoting
         Dim sNatStack As String = String.Empty
 
         Try
-            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "ConflictPct"}, TYPE_LONG, False, 0, 100, 10)
+            If Not mdelAddParam Is Nothing Then mdelAddParam(New String() {Nothing, Nothing, "ConflictPct"}, enuFieldType.enuFieldTypeLong, False, 0, 100, 10)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _

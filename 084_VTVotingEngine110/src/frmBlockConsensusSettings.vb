@@ -297,7 +297,7 @@ Partial Friend Class frmBlockConsensusSettings
 		moShortMatrix = oShortMatrix
 		mbResearch = bResearch
 		
-		ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, AITYPE_PREDICTIVE_WAVELET, False, False, True, False, mdelAddParam)
+		ctlAIEditor1.Initialize(colInputs, System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Input", False, modAITypes.enuAIType.enuFuzzyLogic, False, False, True, False, mdelAddParam)
 		ctlAITarget1.Initialize(System.IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Target", oStopNBar, oStopNPP, nTargetType, False, True, fParameter, sVBATargetLong, sVBATargetShort, mdelAddParam)
 		ctlMatrixSettings1.Initialize(oLongMatrix, True, mbResearch, mdelAddParam)
 		Me.CheckExistance()

@@ -3,8 +3,6 @@ Namespace Global.MicroPred
     Public Class clsNetwork
     End Class
 End Namespace
-Public Class ctlBlockSystemRanking : Inherits UserControl
-End Class
 Public Interface INSOptimize
 End Interface
 Public Structure TypeSymbolFilter

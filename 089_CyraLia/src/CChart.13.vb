@@ -15,7 +15,6 @@ Imports ZenveLor.FIdentifier.enumKnownIdentifiers
 
 #End Region
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")> _
 Partial Public Class CChart
     Implements ZenveLor.IGalmeLia
     Implements ZenveLor.IOTGraph

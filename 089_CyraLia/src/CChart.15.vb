@@ -17,7 +17,6 @@ Imports VTUIControls110
 Imports System.ComponentModel
 Imports System.Windows.Forms
 #End Region
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")> _
 Partial Public Class CChart
     Implements IGalmeLia, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
@@ -591,7 +590,7 @@ Partial Public Class CChart
     ''' <summary>
     ''' With no moDP, bOK is set to False. With no moPicture, neither ByRef flag is touched.
     ''' </summary>
-    Public Sub UpdateCrossHairs(ByRef bRefresh As Boolean, ByRef bOK As Boolean) Implements IOTAnalyzeNotify.UpdateCrossHairs
+    Public Sub UpdateCrossHairs(ByRef bRefresh As Boolean, ByRef bOK As Boolean)
 
         'This is a starting code for the buffered crosshairs
         Dim sError As String = String.Empty
@@ -637,7 +636,7 @@ Partial Public Class CChart
     End Sub
 
 
-    Public Sub SetCrosshairVisible(ByVal bVisible As Boolean) Implements IGalmeLia.SetCrosshairVisible
+    Public Sub SetCrosshairVisible(ByVal bVisible As Boolean)
 
         Dim sError As String = String.Empty
         Try
@@ -658,7 +657,7 @@ Partial Public Class CChart
 
     End Sub
 
-    Public Sub SetCrossHairDate(ByVal dDate As Date) Implements IGalmeLia.SetCrossHairDate
+    Public Sub SetCrossHairDate(ByVal dDate As Date)
         Dim lRec As Integer
 
         Dim sError As String = String.Empty

@@ -9,7 +9,6 @@ Imports ZenveLor
 Imports VelnoMex
 Imports VTExchangeMgr110
 Imports VTVBA110
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")> _
 Partial Public Class CChart
     Implements ZenveLor.IGalmeLia
     Implements ZenveLor.IOTGraph
@@ -218,7 +217,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Private Property PaletteColor(ByVal nPaletteIndex As ZenveLor.enuPCDPalette) As Integer Implements ZenveLor.IOTPicture.PaletteColor
+    Private Property PaletteColor(ByVal nPaletteIndex As ZenveLor.enuPCDPalette) As Integer Implements ZenveLor.IOTPicture.Palette
         Get
             'Return the basic palette of colors for the picture control
             Select Case nPaletteIndex

@@ -11,7 +11,6 @@ Imports VTVBA110
 Imports VTIndicators110
 Imports VTGraphs110
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
 	Implements IGalmeLia, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, ZenveLor.IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
@@ -19,7 +18,7 @@ Partial Public Class CChart
 	'************************************************************************
 	'* Core member for chart plot management
 	'************************************************************************
-    Public Function AddPlottable(ByVal oPlottable As IZalviRo, ByVal sProgID As String, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As IOTSystemPlotEx Implements IGalmeLia.AddPlottable
+    Public Function AddPlottable(ByVal oPlottable As IZalviRo, ByVal sProgID As String, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As IOTSystemPlotEx
         ' Both AddPlottable overloads build the system plot, optionally reset line colours and
         ' widths, optionally draw, and mark the chart dirty.
         Dim strNativeErrorInfo As String = String.Empty
@@ -94,7 +93,7 @@ Partial Public Class CChart
         End Try
     End Function
 
-    Public Function AddPlottable2(ByVal oPlottable As IZalviRo, ByVal sProgID As String, ByVal nSubProgID As Integer, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As ZenveLor.IOTSystemPlotEx Implements ZenveLor.IGalmeLia.AddPlottable2
+    Public Function AddPlottable2(ByVal oPlottable As IZalviRo, ByVal sProgID As String, ByVal nSubProgID As Integer, ByVal bSetDefaults As Boolean, ByVal nChartZone As enuPCDChartZone, ByVal bDraw As Boolean) As ZenveLor.IOTSystemPlotEx
         Dim strNativeErrorInfo As String = String.Empty
 
         Dim lColor As Integer
@@ -354,7 +353,7 @@ Partial Public Class CChart
 
 #End Region
 
-    Public Sub UpdatePlots(ByVal bRender As Boolean, ByVal bDataBased As Boolean, ByVal bSignalsBased As Boolean) Implements IGalmeLia.UpdatePlots
+    Public Sub UpdatePlots(ByVal bRender As Boolean, ByVal bDataBased As Boolean, ByVal bSignalsBased As Boolean)
         Dim strNativeErrorInfo As String = String.Empty
 
         Dim oTempSystemPlot As IOTSystemPlotEx

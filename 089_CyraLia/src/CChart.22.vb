@@ -16,7 +16,6 @@ Imports VTGraphs110.modGlobals
 Imports VTProcess110.modProcessMain
 Imports System.Windows
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
     Implements ZenveLor.IGalmeLia, ZenveLor.IOTGraph, ZenveLor.IOTDataNotify, ZenveLor.IOTAnalyzeNotify, ZenveLor.IOTPicture, ZenveLor.IOTGraphManager, ZenveLor.IOTGraphNotify, IDisposable
 
@@ -26,7 +25,7 @@ Partial Public Class CChart
     ''' as "mnuAddAlert" are what the menu handlers look up, so renaming one here breaks its
     ''' handler.
     ''' </summary>
-    Public Sub CreateChartMenus(ByRef oChartMenu As VelnoMex.CContextMenu) Implements ZenveLor.IOTGraphManager.CreateChartMenus
+    Public Sub CreateChartMenus(ByRef oChartMenu As VelnoMex.CContextMenu)
         Const ksROUTINE As String = "CreateChartsMenu"
 
         Dim sMessage As String = String.Empty
@@ -245,7 +244,7 @@ Partial Public Class CChart
 
     End Sub
 
-    Public Sub PlotOPtionContract() Implements ZenveLor.IOTGraphManager.PlotOPtionContract
+    Public Sub PlotOPtionContract()
 
         Const ksROUTINE As String = ""
 
@@ -260,7 +259,7 @@ Partial Public Class CChart
 
     End Sub
 
-    Public Sub PlotOptionTradePlan() Implements ZenveLor.IOTGraphManager.PlotOptionTradePlan
+    Public Sub PlotOptionTradePlan()
 
         Const ksROUTINE As String = "PlotOptionTradePlan"
 

@@ -11,7 +11,6 @@ Imports VTExchangeMgr110
 Imports System.Drawing.Drawing2D
 Imports VTIndicators110
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
     Implements IGalmeLia
 
@@ -25,7 +24,7 @@ Partial Public Class CChart
     ''' getter then returns its type's default (0, False or Nothing), because nothing is returned
     ''' after End Try.
     ''' </summary>
-    Public ReadOnly Property Top() As Single Implements IGalmeLia.Top
+    Public ReadOnly Property Top() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -45,7 +44,7 @@ Partial Public Class CChart
         End Get
     End Property
 
-    Public ReadOnly Property Width() As Single Implements IGalmeLia.Width
+    Public ReadOnly Property Width() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -62,7 +61,7 @@ Partial Public Class CChart
         End Get
     End Property
 
-    Public ReadOnly Property Height() As Single Implements IGalmeLia.Height
+    Public ReadOnly Property Height() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -79,7 +78,7 @@ Partial Public Class CChart
         End Get
     End Property
 
-    Public Property AutoAdjustMargin() As Boolean Implements IGalmeLia.AutoAdjustMargin
+    Public Property AutoAdjustMargin() As Boolean
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -100,7 +99,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property OptionDataValuesWinPos() As enuDataValuesWinPos Implements IGalmeLia.OptionDataValuesWinPos
+    Public Property OptionDataValuesWinPos() As enuDataValuesWinPos
         Get
 
             Dim ExceptionString As String = String.Empty
@@ -120,7 +119,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property Enable3StatesCrosshairs() As Boolean Implements IGalmeLia.Enable3StatesCrosshairs
+    Public Property Enable3StatesCrosshairs() As Boolean
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -140,7 +139,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property LeftMargin() As Single Implements IGalmeLia.LeftMargin
+    Public Property LeftMargin() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -162,7 +161,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property RightMargin() As Single Implements IGalmeLia.RightMargin
+    Public Property RightMargin() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -184,7 +183,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property OnePixelSizeX() As Single Implements IGalmeLia.OnePixelSizeX
+    Public Property OnePixelSizeX() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -206,7 +205,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property OnePixelSizeY() As Single Implements IGalmeLia.OnePixelSizeY
+    Public Property OnePixelSizeY() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -228,7 +227,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property UserPriceAreaPixelOffset() As Integer Implements IGalmeLia.UserPriceAreaPixelOffset
+    Public Property UserPriceAreaPixelOffset() As Integer
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -249,7 +248,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public ReadOnly Property MinPriceAreaPixelOffset() As Integer Implements IGalmeLia.MinPriceAreaPixelOffset
+    Public ReadOnly Property MinPriceAreaPixelOffset() As Integer
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -304,7 +303,7 @@ Partial Public Class CChart
     End Function
 
 
-    Public Property Key() As String Implements IGalmeLia.Key
+    Public Property Key() As String
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -322,7 +321,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public ReadOnly Property SelectedPlot() As IOTSystemPlotEx Implements IGalmeLia.SelectedPlot
+    Public ReadOnly Property SelectedPlot() As IOTSystemPlotEx
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -344,7 +343,7 @@ Partial Public Class CChart
         End Get
     End Property
 
-    Public Property WindowState() As FormWindowState Implements IGalmeLia.WindowState
+    Public Property WindowState() As FormWindowState
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -370,7 +369,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property Visible() As Boolean Implements IGalmeLia.Visible
+    Public Property Visible() As Boolean
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -479,7 +478,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property AdjustDateScale() As Single Implements IGalmeLia.AdjustDateScale
+    Public Property AdjustDateScale() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -504,7 +503,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property AdjustDateOffsetTotal() As Single Implements IGalmeLia.AdjustDateOffsetTotal
+    Public Property AdjustDateOffsetTotal() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -532,7 +531,7 @@ Partial Public Class CChart
         End Set
     End Property
 
-    Public Property AdjustDateOffset() As Single Implements IGalmeLia.AdjustDateOffset
+    Public Property AdjustDateOffset() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -587,7 +586,7 @@ Partial Public Class CChart
     End Property
 
     '-- PRICESCALE
-    Public Property AdjustPriceScale() As Single Implements IGalmeLia.AdjustPriceScale
+    Public Property AdjustPriceScale() As Single
         Get
             Dim ExceptionString As String = String.Empty
 
@@ -609,23 +608,6 @@ Partial Public Class CChart
             End If
             SetDirty("AdjustPriceScale")
         End Set
-    End Property
-
-    Public ReadOnly Property AdjustPriceOffset() As Single Implements IGalmeLia.AdjustPriceOffset
-        Get
-            Dim ExceptionString As String = String.Empty
-
-            Try
-                ' This property is read-only here. Because a nonzero value makes NumRec
-                ' assignments reclip, it affects more than the drawn offset.
-                Return mfAdjustPriceOffset
-
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), ExceptionString)
-
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ExceptionString, False)
-
-            End Try
-        End Get
     End Property
 #End Region
 

@@ -14,7 +14,6 @@ Imports VTGraphs110.CGCustomCharting
 Imports VTGraphs110
 Imports VTTextBox110
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
 	Implements IGalmeLia, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
@@ -229,7 +228,7 @@ Partial Public Class CChart
 		End Set
 	End Property
 
-	Public Property DebugMode() As Boolean Implements IOTGraph.DebugMode
+	Public Property DebugMode() As Boolean
 		Get
 			Dim sTrace As String = String.Empty
 
@@ -249,7 +248,7 @@ Partial Public Class CChart
 		End Set
 	End Property
 
-	Public ReadOnly Property Picture() As IOTPicture Implements IOTGraph.Picture
+	Public ReadOnly Property Picture() As IOTPicture
 		Get
 			Dim sTrace As String = String.Empty
 

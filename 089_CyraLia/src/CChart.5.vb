@@ -4,7 +4,6 @@ Imports ZenveLor
 Imports VTProcess110
 Imports System.Collections.Generic
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")> _
 Partial Public Class CChart
 	Implements IGalmeLia
 	Implements IOTGraph
@@ -47,7 +46,7 @@ Partial Public Class CChart
 	''' <summary>
 	''' Read-only here, so the real-time feed can only be set from inside the class.
 	''' </summary>
-	Public ReadOnly Property RTData() As CRTData Implements IGalmeLia.RTData
+	Public ReadOnly Property RTData() As CRTData
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try
@@ -61,7 +60,7 @@ Partial Public Class CChart
 	''' <summary>
 	''' Read-only here, so the analysis results can only be set from inside the class.
 	''' </summary>
-	Public ReadOnly Property Analyze() As CAnalyze Implements IGalmeLia.Analyze
+	Public ReadOnly Property Analyze() As CAnalyze
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try

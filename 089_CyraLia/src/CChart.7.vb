@@ -5,7 +5,7 @@ Imports VelnoMex
 Imports VTProcess110
 Imports VTVBA110
 
-<Microsoft.VisualBasic.ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")> Partial Public Class CChart
+Partial Public Class CChart
     Implements ZenveLor.IGalmeLia
     Implements ZenveLor.IOTGraph
     Implements ZenveLor.IOTDataNotify
@@ -101,7 +101,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public ReadOnly Property NumGraphs() As Integer Implements ZenveLor.IOTGraphManager.NumGraphs
+    Public ReadOnly Property NumGraphs() As Integer
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -113,7 +113,7 @@ Imports VTVBA110
         End Get
     End Property
 
-    Public Function GetGraph(ByVal nGraphType As ZenveLor.enuGraphType, ByVal nTag As Integer) As ZenveLor.IOTGraph Implements ZenveLor.IOTGraphManager.GetGraph
+    Public Function GetGraph(ByVal nGraphType As ZenveLor.enuGraphType, ByVal nTag As Integer) As ZenveLor.IOTGraph
         Dim oGraph As ZenveLor.IOTGraph
 
         Dim sNativeStack As String = String.Empty
@@ -135,7 +135,7 @@ Imports VTVBA110
         End Try
     End Function
 
-    Public ReadOnly Property FirstBarDate() As Date Implements ZenveLor.IOTGraphManager.FirstBarDate
+    Public ReadOnly Property FirstBarDate() As Date
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -154,7 +154,7 @@ Imports VTVBA110
             End Try
         End Get
     End Property
-    Public ReadOnly Property LastBarDate() As Date Implements ZenveLor.IOTGraphManager.LastBarDate
+    Public ReadOnly Property LastBarDate() As Date
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -190,7 +190,7 @@ Imports VTVBA110
         End Set
     End Property
     ' can determine Zoom Status.
-    Public Property ExpandedSide() As Boolean
+    Public Property ExpandedSide() As Boolean Implements ZenveLor.IGalmeLia.ExpandedSide
         Get
             Dim sNativeStack As String = String.Empty
             Try
@@ -275,7 +275,7 @@ Imports VTVBA110
 
 
     ' Provide a non-ctrl * support method version for moving charts.
-    Public Sub Move(ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single) Implements ZenveLor.IOTPicture.Move
+    Public Sub Move(ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single) Implements ZenveLor.IOTGraph.Move
         Dim sNativeStack As String = String.Empty
         Try
             'Can't set scales if we don't know dimensions and aren't iniitialized

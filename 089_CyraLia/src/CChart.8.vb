@@ -12,7 +12,6 @@ Imports CyraLia.modTypes
 Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
     Implements ZenveLor.IGalmeLia
     Implements ZenveLor.IOTGraph
@@ -72,7 +71,7 @@ Partial Public Class CChart
         End Try
     End Sub
 
-    Public Sub PaneRemove(nPlotArea As enuPCDChartZone) Implements ZenveLor.IGalmeLia.PaneRemove
+    Public Sub PaneRemove(nPlotArea As enuPCDChartZone)
         Dim sProcName As String = "PaneRemove"
         Dim sCaller As String
         Dim sNativeInfo As String = String.Empty
@@ -107,7 +106,7 @@ Partial Public Class CChart
             Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
-    Public Sub PaneInsert(nPlotArea As enuPCDChartZone) Implements ZenveLor.IGalmeLia.PaneInsert
+    Public Sub PaneInsert(nPlotArea As enuPCDChartZone)
         Dim sProcName As String = "PaneInsert"
         Dim sCaller As String
         Dim sNativeInfo As String = String.Empty
@@ -153,7 +152,7 @@ Partial Public Class CChart
             Call LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
-    Public Sub PaneMove(nFromPlotArea As enuPCDChartZone, nToPlotArea As enuPCDChartZone) Implements ZenveLor.IGalmeLia.PaneMove
+    Public Sub PaneMove(nFromPlotArea As enuPCDChartZone, nToPlotArea As enuPCDChartZone)
         Dim sProcName As String = "PaneMove"
         Dim sCaller As String
         Dim sNativeInfo As String = String.Empty
@@ -235,7 +234,7 @@ Partial Public Class CChart
         Next oPlot
         matPlotInfo(nToPlotArea) = matPlotInfo(nFromPlotArea)
     End Sub
-    Public Function ChartZoneFromPoint(fX As Single, fY As Single) As enuPCDChartZone Implements ZenveLor.IGalmeLia.ChartZoneFromPoint
+    Public Function ChartZoneFromPoint(fX As Single, fY As Single) As enuPCDChartZone
         Dim sProcName As String = "ChartZoneFromPoint"
         Dim sCaller As String
         Dim sNativeInfo As String = String.Empty

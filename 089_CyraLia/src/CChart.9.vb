@@ -17,7 +17,6 @@ Imports System.Drawing
 #If LINUX Then
 #End If
 
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", "0453E496-732F-4487-859E-BFD1CC97D681", "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Partial Public Class CChart
     Implements IGalmeLia, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
@@ -424,7 +423,7 @@ continue_for:
     ''' Only stores the pattern; the next pattern plot in PlotPlotObject uses it when the key is not
     ''' empty. Errors here are logged with False, unlike the mouse handlers.
     ''' </summary>
-    Public Sub PlotSpecificPattern(ByVal dPatterStartDate As Date, ByVal dPatternBreakDate As Date, ByVal sPatterName As String, ByVal sPatternKey As String) Implements IGalmeLia.PlotSpecificPattern
+    Public Sub PlotSpecificPattern(ByVal dPatterStartDate As Date, ByVal dPatternBreakDate As Date, ByVal sPatterName As String, ByVal sPatternKey As String)
         Dim sCallstack As String = String.Empty
 
         Try

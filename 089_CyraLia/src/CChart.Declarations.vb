@@ -10,9 +10,6 @@ Imports VT.StandardOffice.Interop.MSOutl
 Imports VTUIControls110
 
 ' Chart platform
-<ComClass("2EC3463A-51E7-4558-84BF-95E96A23B02E", _
-     "0453E496-732F-4487-859E-BFD1CC97D681", _
-     "806CA2BC-E27B-4BBF-A4DC-F531E93B7E07")>
 Public Partial Class CChart
     Implements IGalmeLia
     Implements IOTGraph
@@ -352,7 +349,7 @@ Public Partial Class CChart
         End Try
     End Function
 
-    Public Sub SwitchToCustomIfApplicable() Implements IGalmeLia.SwitchToCustomIfApplicable
+    Public Sub SwitchToCustomIfApplicable()
         Dim sNativeInfo As String = String.Empty
         Dim bCreateCustom As Boolean
         Dim nResult As MsgBoxResult
@@ -387,7 +384,7 @@ Public Partial Class CChart
         End Try
     End Sub
 
-    Public Function SwitchToCustomDeleteAll() As Boolean Implements IGalmeLia.SwitchToCustomDeleteAll
+    Public Function SwitchToCustomDeleteAll() As Boolean
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -498,7 +495,7 @@ Public Partial Class CChart
         End Try
     End Function
 
-    Public Function TotalBars() As Integer Implements IGalmeLia.TotalBars
+    Public Function TotalBars() As Integer
         Dim sNativeInfo As String = String.Empty
 
         Try

@@ -26,10 +26,6 @@ Partial Public Class CChart
   Implements IOTGraphNotify
   Implements System.IDisposable
 
-  Private NumRec As Integer
-  Private RightDate As Date
-  Private BacktestStart As Date
-  Private BacktestEnd As Date
 
   ''' <summary>
   ''' Slots from 67 up are handed out by CreateScale and freed by DestroyScale. Lower slots are
@@ -198,7 +194,7 @@ Partial Public Class CChart
     End Set
   End Property
 #Region "IGalmeLia ---------------------------------------- PUBLIC INTERFACE"
-  Private Property IGalmeLia_NumRec() As Integer Implements IGalmeLia.NumRec
+  Private Property IGalmeLia_NumRec() As Integer
     Get
       Return NumRec
     End Get
@@ -207,7 +203,7 @@ Partial Public Class CChart
     End Set
   End Property
 
-  Private Property IGalmeLia_RightDate() As Date Implements IGalmeLia.RightDate
+  Private Property IGalmeLia_RightDate() As Date
     Get
       Return RightDate
     End Get
@@ -216,7 +212,7 @@ Partial Public Class CChart
     End Set
   End Property
 
-  Public Property IGalmeLia_BTStartDate() As Date
+  Public Property IGalmeLia_BTStartDate() As Date Implements IGalmeLia.BTStartDate
     Get
       Dim sNativeStack As String = String.Empty
       Try
@@ -233,7 +229,7 @@ Partial Public Class CChart
     End Set
   End Property
 
-  Public Property IGalmeLia_BTEndDate() As Date
+  Public Property IGalmeLia_BTEndDate() As Date Implements IGalmeLia.BTEndDate
     Get
       Dim sNativeStack As String = String.Empty
       Try
@@ -273,14 +269,14 @@ Partial Public Class CChart
   '+++++++++++++++++++
   '//In case someone used defproperty to access a property (instead of method_object)
   '//then we must explicitly define this property within the class
-  Private ReadOnly Property IGalmeLia_DP() As IOTDP Implements IGalmeLia.DP
+  Private ReadOnly Property IGalmeLia_DP() As IOTDP
     Get
       ' Without this parameterless overload, default-property access would not resolve to moDP.
       Return CType(moDP, IOTDP)
     End Get
   End Property
   '+++++++++++++++++++
-  Private ReadOnly Property IGalmeLia_DP(ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements IGalmeLia.DP
+  Private ReadOnly Property IGalmeLia_DP(ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements IGalmeLia.DPEx
     Get
       ' This returns a DP for the requested periodicity and compression but does not change moDP
       ' or the chart's current periodicity.
@@ -383,7 +379,7 @@ Partial Public Class CChart
   '*************************<-----v4.5
 
   Private Function IOTPicture_Clip(ByVal nChartZone As ZenveLor.enuPCDChartZone, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fDevWidth As Single, _
-             ByVal fDevHeight As Single, Optional ByVal fHPixelOffset As Single = 0, Optional ByVal fVPixelOffset As Single = 0) As Boolean Implements IOTPicture.Clip
+             ByVal fDevHeight As Single, ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean Implements IOTPicture.Clip
 
     Dim nChartArea As enuChartArea
 
@@ -417,7 +413,7 @@ Partial Public Class CChart
   End Property
 
   '*************************
-  Private ReadOnly Property IOTPicture_Scale(ByVal lScale As Integer) As ZenveLor.TypeUserScale Implements IOTPicture.Scale
+  Private ReadOnly Property IOTPicture_Scale(ByVal lScale As Integer) As ZenveLor.TypeUserScale Implements IOTPicture.UserScales
     Get
       ' There is no range check, so an index at or past mlNumScales throws
       ' IndexOutOfRangeException.
@@ -429,7 +425,7 @@ Partial Public Class CChart
     ' must line up.
     IOTPicture_WithinArea = WithinArea(CType(nScale, enuChartArea), fX, fY, bIncludeBorder)
   End Function
-  Private Function IOTPicture_CreateBuffer(ByVal oGraph As IOTGraph, ByVal lZOrder As enuZOrder, Optional ByVal sDescription As String = "") As Integer Implements IOTPicture.CreateBuffer
+  Private Function IOTPicture_CreateBuffer(ByVal oGraph As IOTGraph, ByVal lZOrder As enuZOrder, ByVal sDescription As String) As Integer Implements IOTPicture.CreateBuffer
     If moPicture Is Nothing Then
       ' A handle of 0 means no buffer was created because no picture is attached.
       Return 0

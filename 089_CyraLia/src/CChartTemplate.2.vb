@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ZenveLor
 
-<Microsoft.VisualBasic.ComClass("B1AC455E-5B64-4025-B200-9DCE6F491C37", "758C7A6D-7A8D-41F1-96A6-45DD0F0F1BC6", "E7C116D3-5438-4557-8B6E-77F74A7C33F3")> Partial Public Class CChartTemplate
+Partial Public Class CChartTemplate
     Implements IOTVBAScriptNotify
     Implements IChartTemplate
     Implements System.IDisposable

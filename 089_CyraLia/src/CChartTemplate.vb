@@ -16,7 +16,7 @@ Imports ZenveLor.modOTError
     ''' change sets the flag, assigning the old value back leaves it True. No setter here ever
     ''' clears it.
     ''' </summary>
-    Public Property ShowTargetCycles As Boolean Implements IChartTemplate.ShowTargetCycles
+    Public Property ShowTargetCycles As Boolean
         Get
             ' Starts empty so the log text can still be built if the filter leaves it unset.
             Dim sExceptionInfo As String = String.Empty
@@ -45,7 +45,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property ShowTargetProjection() As Boolean Implements ZenveLor.IChartTemplate.ShowTargetProjection
+    Public Property ShowTargetProjection() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -64,7 +64,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property ShowTargetRuleOfEights() As Boolean Implements ZenveLor.IChartTemplate.ShowTargetRuleOfEights
+    Public Property ShowTargetRuleOfEights() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -83,7 +83,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property HorizontalProjection() As Integer Implements ZenveLor.IChartTemplate.HorizontalProjection
+    Public Property HorizontalProjection() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -104,7 +104,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property VerticalProjection() As Single Implements ZenveLor.IChartTemplate.VerticalProjection
+    Public Property VerticalProjection() As Single
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -125,7 +125,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScope As String Implements IChartTemplate.TradeScope
+    Public Property TradeScope As String
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -150,7 +150,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property SymbolTradeScope As Boolean Implements IChartTemplate.SymbolTradeScope
+    Public Property SymbolTradeScope As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -173,7 +173,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeLowColor() As Integer Implements ZenveLor.IChartTemplate.TradeScopeLowColor
+    Public Property TradeScopeLowColor() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -192,7 +192,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeMiddleColor() As Integer Implements ZenveLor.IChartTemplate.TradeScopeMiddleColor
+    Public Property TradeScopeMiddleColor() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -211,7 +211,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeHighColor() As Integer Implements ZenveLor.IChartTemplate.TradeScopeHighColor
+    Public Property TradeScopeHighColor() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -230,7 +230,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeLowColorValue() As Single Implements ZenveLor.IChartTemplate.TradeScopeLowColorValue
+    Public Property TradeScopeLowColorValue() As Single
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -251,7 +251,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeMiddleColorValue() As Single Implements ZenveLor.IChartTemplate.TradeScopeMiddleColorValue
+    Public Property TradeScopeMiddleColorValue() As Single
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -270,7 +270,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopeHighColorValue() As Single Implements ZenveLor.IChartTemplate.TradeScopeHighColorValue
+    Public Property TradeScopeHighColorValue() As Single
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -289,7 +289,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property HorizontalMargin() As Integer Implements ZenveLor.IChartTemplate.HorizontalMargin
+    Public Property HorizontalMargin() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -308,7 +308,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property AdjustVerticalScale() As Boolean Implements ZenveLor.IChartTemplate.AdjustVerticalScale
+    Public Property AdjustVerticalScale() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -329,7 +329,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property TradeScopePlotHistorical() As Boolean Implements ZenveLor.IChartTemplate.TradeScopePlotHistorical
+    Public Property TradeScopePlotHistorical() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -350,7 +350,7 @@ Imports ZenveLor.modOTError
     End Property
 
 
-    Public Property ShowBidAsk() As Boolean Implements ZenveLor.IChartTemplate.ShowBidAsk
+    Public Property ShowBidAsk() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -368,7 +368,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property LogScale() As Boolean Implements ZenveLor.IChartTemplate.LogScale
+    Public Property LogScale() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -387,7 +387,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property ScaleAtLeft() As Boolean Implements ZenveLor.IChartTemplate.ScaleAtLeft
+    Public Property ScaleAtLeft() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -406,7 +406,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property DateScalePixelOffset() As Integer Implements ZenveLor.IChartTemplate.DateScalePixelOffset
+    Public Property DateScalePixelOffset() As Integer
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -425,7 +425,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property SignalsVisible() As Boolean Implements ZenveLor.IChartTemplate.SignalsVisible
+    Public Property SignalsVisible() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -443,7 +443,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property PlotVotedSignals() As Boolean Implements ZenveLor.IChartTemplate.PlotVotedSignals
+    Public Property PlotVotedSignals() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -470,7 +470,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property VotedSignalSizeMultiplier() As Single Implements ZenveLor.IChartTemplate.VotedSignalSizeMultiplier
+    Public Property VotedSignalSizeMultiplier() As Single
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -496,7 +496,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property ShowStops() As Boolean Implements ZenveLor.IChartTemplate.ShowStops
+    Public Property ShowStops() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 
@@ -522,7 +522,7 @@ Imports ZenveLor.modOTError
         End Set
     End Property
 
-    Public Property ShowReinforcedSignals() As Boolean Implements ZenveLor.IChartTemplate.ShowReinforcedSignals
+    Public Property ShowReinforcedSignals() As Boolean
         Get
             Dim sExceptionInfo As String = String.Empty
 

@@ -7,9 +7,7 @@ Imports VelnoMex
 ''' separate list of custom templates keyed by ID. The fixed GUIDs give the COM class and interface
 ''' stable identities, and registered COM clients rely on them.
 ''' </summary>
-<System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), _
-Microsoft.VisualBasic.ComClass(CChartTemplateMgr.ClassId, CChartTemplateMgr.InterfaceId), _
-System.Runtime.InteropServices.Guid("18A2303D-E1EE-4422-9B1C-C9DC0A78A39F")> _
+<Microsoft.VisualBasic.ComClass(CChartTemplateMgr.ClassId, CChartTemplateMgr.InterfaceId)> _
 Public Class CChartTemplateMgr
     Implements ZenveLor.IChartTemplateManager
     Implements ZenveLor.IOTVBAScriptNotify
@@ -225,7 +223,7 @@ Public Class CChartTemplateMgr
     ''' Fills asNames with the template names in the list's sort order and returns the count. With
     ''' no templates, ReDim to -1 gives a zero-length array and the result is 0.
     ''' </summary>
-    Public Function GetTemplateNames(ByRef asNames As String()) As Integer
+    Public Function GetTemplateNames(ByRef asNames As String()) As Integer Implements ZenveLor.IChartTemplateManager.GetTemplateNames
 
         Dim sError As String
         Dim e As System.Exception

@@ -175,7 +175,7 @@ Public Class CEasySetup
     ''' <summary>
     ''' The index is the ordinal key, not a position; an absent ordinal throws KeyNotFoundException.
     ''' </summary>
-    Default Public ReadOnly Property Column(nOrdinal As Integer) As IEasySetupColumn Implements ZenveLor.IEasySetup.Column
+    Default Public ReadOnly Property Column(nOrdinal As Integer) As IEasySetupColumn
         Get
             Const PROCEDURE_NAME As String = "Column"
             Dim sException As String = String.Empty
@@ -194,7 +194,7 @@ Public Class CEasySetup
         End Get
     End Property
 
-    Public ReadOnly Property SetupReadOnly() As Boolean Implements ZenveLor.IEasySetup.SetupReadOnly
+    Public ReadOnly Property SetupReadOnly() As Boolean
         Get
             Const PROCEDURE_NAME As String = "SetupReadOnly"
             Dim sException As String = String.Empty
@@ -248,7 +248,7 @@ Public Class CEasySetup
     ''' Only the name changes here. Saved scripts and rule function names still carry the old name
     ''' until they are saved again.
     ''' </summary>
-    Public Sub Rename(ByVal sNewName As String) Implements ZenveLor.IEasySetup.Rename
+    Public Sub Rename(ByVal sNewName As String)
         Const PROCEDURE_NAME As String = "Rename"
         Dim sException As String = String.Empty
 
@@ -337,7 +337,7 @@ Public Class CEasySetup
     End Sub
 
     Public Function TryGetColumn(ByVal nOrdinal As Integer,
-                            ByRef oColumn As IEasySetupColumn) As Boolean
+                            ByRef oColumn As IEasySetupColumn) As Boolean Implements IEasySetup.TryGetColumn
 
         Const PROCEDURE_NAME As String = "TryGetColumn"
         Dim sException As String = String.Empty
@@ -394,7 +394,7 @@ Public Class CEasySetup
         End Select
     End Function
 
-    Public Sub Load(ByVal sFile As String) Implements ZenveLor.IEasySetup.Load
+    Public Sub Load(ByVal sFile As String)
         Const PROCEDURE_NAME As String = "Load"
         Dim sException As String = String.Empty
 
@@ -448,7 +448,7 @@ Public Class CEasySetup
         End Try
     End Sub
 
-    Public Sub Save(ByVal sFile As String) Implements ZenveLor.IEasySetup.Save
+    Public Sub Save(ByVal sFile As String)
         Const PROCEDURE_NAME As String = "Save"
         Dim sException As String = String.Empty
 
@@ -533,7 +533,7 @@ Public Class CEasySetup
         End Try
     End Sub
 
-    Public Function Compile() As Boolean Implements ZenveLor.IEasySetup.Compile
+    Public Function Compile() As Boolean
         Const PROCEDURE_NAME As String = "Compile"
         Dim sException As String = String.Empty
 
@@ -589,7 +589,7 @@ Public Class CEasySetup
         End Try
     End Function
 
-    Public Sub SaveScripts() Implements ZenveLor.IEasySetup.SaveScripts
+    Public Sub SaveScripts()
         Const PROCEDURE_NAME As String = "SaveScripts"
         Dim sException As String = String.Empty
 

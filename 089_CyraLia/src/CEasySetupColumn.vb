@@ -123,7 +123,7 @@ Public Class CEasySetupColumn
         End Try
     End Function
 
-    Public Sub Load(ByVal xmlNode As XmlNode) Implements IEasySetupColumn.Load
+    Public Sub Load(ByVal xmlNode As XmlNode)
         Dim strDetails As String = String.Empty
 
         Dim oRule As CEasySetupColorRule
@@ -269,7 +269,7 @@ Public Class CEasySetupColumn
     End Sub
 
     Public Function GetColor(ByVal oDP As COTDPBase, ByVal nRec As Integer, _
-                                ByRef nConditionIndex As Integer, ByRef nColorIndex As Integer) As Boolean
+                                ByRef nConditionIndex As Integer, ByRef nColorIndex As Integer) As Boolean Implements IEasySetupColumn.GetColor
         Dim strDetails As String = String.Empty
 
         Dim oRule As CEasySetupColorRule

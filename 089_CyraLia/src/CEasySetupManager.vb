@@ -132,7 +132,7 @@ Public Class CEasySetupManager
         End Try
     End Function
 
-    Public ReadOnly Property Path() As String Implements IEasySetupManager.Path
+    Public ReadOnly Property Path() As String
         Get
 
             Dim sSource As String = String.Empty
@@ -281,7 +281,7 @@ Public Class CEasySetupManager
         End Try
     End Function
 
-    Public Sub Add(ByVal oSetup As IEasySetup) Implements IEasySetupManager.Add
+    Public Sub Add(ByVal oSetup As IEasySetup)
 
         Dim sSource As String = String.Empty
 
@@ -294,7 +294,7 @@ Public Class CEasySetupManager
         End Try
     End Sub
 
-    Public Sub Remove(ByVal sName As String) Implements IEasySetupManager.Remove
+    Public Sub Remove(ByVal sName As String)
 
         Dim sSource As String = String.Empty
 
@@ -314,7 +314,7 @@ Public Class CEasySetupManager
     ''' <summary>
     ''' Removes only the file on disk; the in-memory collection is left as it is.
     ''' </summary>
-    Public Sub Delete(ByVal sName As String) Implements IEasySetupManager.Delete
+    Public Sub Delete(ByVal sName As String)
 
         Dim sSource As String = String.Empty
 
@@ -329,7 +329,7 @@ Public Class CEasySetupManager
         End Try
     End Sub
 
-    Public Sub Rename(ByVal sOldName As String, ByVal sNewName As String) Implements IEasySetupManager.Rename
+    Public Sub Rename(ByVal sOldName As String, ByVal sNewName As String)
 
         Dim sSource As String = String.Empty
 
@@ -353,7 +353,7 @@ Public Class CEasySetupManager
         End Try
     End Sub
 
-    Public Function Contains(ByVal sName As String) As Boolean Implements IEasySetupManager.Contains
+    Public Function Contains(ByVal sName As String) As Boolean
 
         Dim sSource As String = String.Empty
 
@@ -370,7 +370,7 @@ Public Class CEasySetupManager
     ''' live setups untouched. Returns False on cancel or when the copy compares equal to the global
     ''' manager.
     ''' </summary>
-    Public Function Edit() As Boolean
+    Public Function Edit() As Boolean Implements IEasySetupManager.Edit
 
         Dim sSource As String = String.Empty
 
@@ -596,7 +596,7 @@ Public Class CEasySetupManager
     ''' days is "D5" and 15 minutes is "15". DecodeTimeframe reverses this. Other periodicities
     ''' throw.
     ''' </summary>
-    Public Function CodeTimeframe(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String
+    Public Function CodeTimeframe(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String Implements IEasySetupManager.CodeTimeframe
 
         Dim sSource As String = String.Empty
 
@@ -664,7 +664,7 @@ Public Class CEasySetupManager
     ''' Colour indexes are 1-based. Index 0, negatives and indexes past the palette give black. With
     ''' the 9-entry default palette, 1 gives the first entry and 10 gives black.
     ''' </summary>
-    Public Function GetColor(ByVal nColorIndex As Integer) As Integer
+    Public Function GetColor(ByVal nColorIndex As Integer) As Integer Implements IEasySetupManager.GetColor
 
         Dim sSource As String = String.Empty
 
@@ -698,7 +698,7 @@ Public Class CEasySetupManager
     ''' Returns the 1-based index of the first entry with an equal ARGB value, alpha included, or -1
     ''' when none matches.
     ''' </summary>
-    Public Function GetColorIndex(ByVal nColor As Integer) As Integer
+    Public Function GetColorIndex(ByVal nColor As Integer) As Integer Implements IEasySetupManager.GetColorIndex
 
         Dim sSource As String = String.Empty
 

@@ -727,7 +727,7 @@ Partial Public Class CSeasonalityModule
   End Sub
 
 #Region "Properties"
-  Public Property MarketRelative() As Boolean
+  Public Property MarketRelative() As Boolean Implements ISeasonalityModuleBase.MarketRelative
     Get
       Dim sFuncParams As String = String.Empty
       Try
@@ -745,7 +745,7 @@ Partial Public Class CSeasonalityModule
 
     End Set
   End Property
-  Public Property ReferenceSymbol() As String
+  Public Property ReferenceSymbol() As String Implements ISeasonalityModuleBase.ReferenceSymbol
     Get
       Dim sFuncParams As String = String.Empty
       Try

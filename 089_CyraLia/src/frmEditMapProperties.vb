@@ -21,9 +21,6 @@ Partial Public Class frmEditMapProperties
     ''' the form. It can be Nothing, which is why Dispose checks it.
     ''' </summary>
     Private components As System.ComponentModel.IContainer
-    Friend WithEvents cmdLongSignalColor As System.Windows.Forms.Button
-    Friend WithEvents lblLongSignalColor As System.Windows.Forms.Label
-    Friend WithEvents lblLongSignal As System.Windows.Forms.Label
 #Enable Warning IDE1006 ' Naming Styles
 #Enable Warning IDE0079 ' Remove unnecessary suppression
 

@@ -11,7 +11,6 @@ Imports VelnoMex.modDBUtils
 Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 Imports VTExchangeMgr110.CTradePeriodMgr
-Imports ZenveLor.INSCollection
 Imports ZenveLor.INSCollection.INSEnumerator
 Imports CyraLia.frmSymbolList
 

@@ -225,7 +225,7 @@ Partial Public Class CBatchDownload
 				If LoadHistory(tSymbol, Date.MaxValue, Integer.MaxValue, atBars, nNumBars) Then
 					sMSDirectory = sMetaStockPath & "\" & CFileDatabase.SymbolToPath(tSymbol.sSymbol)
 					ConvertBarsToArrays(atBars, nNumBars, adEODDate, anEODOpen, anEODHigh, anEODLow, anEODClose, anEODVolume, anOpenInterest)
-					Call oFN.SaveData(atSymbol(nSymbol).sSymbol, atSymbol(nSymbol).sCountry, atSymbol(nSymbol).sExchange, atSymbol(nSymbol).nType, atSymbol(nSymbol).sName, sMSDirectory, nProfileMode, ZenveLor.enuPeriodicity.enuDaily, 1, False, nNumBars, adEODDate, anEODOpen, anEODHigh, anEODLow, anEODClose, anEODVolume, anOpenInterest, nFundOffset, #1/1/1900#)
+					Call oFN.SaveData(atSymbol(nSymbol).sSymbol, atSymbol(nSymbol).sCountry, atSymbol(nSymbol).sExchange, atSymbol(nSymbol).nType, atSymbol(nSymbol).sName, sMSDirectory, nProfileMode, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False, nNumBars, adEODDate, anEODOpen, anEODHigh, anEODLow, anEODClose, anEODVolume, anOpenInterest, nFundOffset, #1/1/1900#)
 				End If
 				
 				' Progress is the percentage of symbols processed: after the 2nd of 4 symbols it

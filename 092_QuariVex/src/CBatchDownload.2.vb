@@ -230,7 +230,7 @@ Partial Public Class CBatchDownload
 
             ' Scan entitlement requires a local scan install and a US stock entitlement. This one
             ' flag is then used for every symbol type below.
-            gbOmniScanEntitled = gbOmniScanInstalled AndAlso loginData.IsEntitledForOmniScans("US", ZenveLor.enuSymbolType.enuStock)
+            gbOmniScanEntitled = gbOmniScanInstalled AndAlso loginData.IsEntitledForOmniScans("US", ZenveLor.enuSymbolType.enuSymbolTypeStock)
 
             ' The progress arrays are indexed by symbol type, in the same order as manSymbolType.
             mbGuessUpdate = CalculateOverallProgressFractions(adGWPercent, adOverallPercent)
@@ -249,7 +249,7 @@ Partial Public Class CBatchDownload
 
                     ' A skipped options type jumps straight to the next type, so no completion
                     ' line is logged for it.
-                    If (anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuOption OrElse anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuENOption) Then
+                    If (anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeOption OrElse anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeOption) Then
                         If Not VelnoMex.modUtilityMain.goGlobals.DownloadOptionsModelingData Then
                             ZenveLor.modOTError.Log("DownloadBatch: Options modeling data download skipped, user option.")
                             Continue For
@@ -297,7 +297,7 @@ Partial Public Class CBatchDownload
                         If bData Then
                             goDBCD.LastCompleteDate("US", manSymbolType(nSymbolType)) = madLastCompleteDate(nSymbolType)
                             ' Only the date part is kept for stocks.
-                            If manSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuStock Then gdStocksLastCompleteDate = madLastCompleteDate(nSymbolType).Date
+                            If manSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeStock Then gdStocksLastCompleteDate = madLastCompleteDate(nSymbolType).Date
                             goDBCD.LastUpdatedDate("US", manSymbolType(nSymbolType)) = madLastUpdatedDate(nSymbolType)
                         Else
                             If gbOmniScanEntitled AndAlso VelnoMex.modUtilityMain.goGlobals.DownloadCurrentFundamentals Then
@@ -410,7 +410,7 @@ Partial Public Class CBatchDownload
                 For nSymbolType = 0 To mnNumSymbolTypes - 1
                     If ProcessIsCancelled() Then Exit For
 
-                    If (anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuOption OrElse anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuENOption) Then
+                    If (anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeOption OrElse anSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeOption) Then
                         If Not VelnoMex.modUtilityMain.goGlobals.DownloadOptionsModelingData Then
                             ZenveLor.modOTError.Log("DownloadBatch: Options modeling data update skipped, user option.")
                             Continue For
@@ -418,7 +418,7 @@ Partial Public Class CBatchDownload
                     End If
 
                     If manSymbolType(nSymbolType) <> -1 Then
-                        If manSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuStock Then
+                        If manSymbolType(nSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeStock Then
                             ' Scans are initialised only for entitled stock databases that are not
                             ' in partial download mode. The Finally resets the status under the
                             ' same test, pairing with InitializeStatus below.

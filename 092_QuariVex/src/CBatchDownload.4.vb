@@ -205,7 +205,7 @@ Partial Public Class CBatchDownload
             EndUpdateHistory(moUpdateHistState, sCountry, nSymbolType)
 
             ' Lists, fields and scans are refreshed only for stocks outside maintenance mode.
-            If Not mbMaintenance AndAlso nSymbolType = enuSymbolType.Stocks Then
+            If Not mbMaintenance AndAlso nSymbolType = enuSymbolType.enuSymbolTypeStock Then
                 If goSymbolListManager IsNot Nothing AndAlso goSymbolListManager.IsInitialized Then
                     If mbListsUpdated Then goSymbolListManager.LoadAllLists()
                     If mbFieldsUpdated Then goFundamentalScans.RaiseFieldsUpdatedEvent()
@@ -485,7 +485,7 @@ Partial Public Class CBatchDownload
             ' GetFileInfo reports history data. bCacheRefreshed then stops the later branch from
             ' loading it a second time.
             If bNeedToCompact OrElse _
-               goDBUpdates.GetFileInfo(enuFileType.HistoryData, "US", moUpdateHistState.SymbolType, #1/1/1970#, True, Nothing, 0) Then
+               goDBUpdates.GetFileInfo(enuFileType.enuHistory, "US", moUpdateHistState.SymbolType, #1/1/1970#, True, Nothing, 0) Then
                 OTError.TraceVerbose("SetStatusMessageMinor")
                 moFrm.SetStatusMessageMinor(TL("Loading the data files into memory..."))
 

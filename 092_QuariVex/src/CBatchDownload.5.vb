@@ -322,7 +322,7 @@ Partial Public Class CBatchDownload
                 For nFile = 0 To nNumFiles - 1
                     CheckHistUpdateCanceled()
                     TraceInfo("{0}: Processing history updates ({1})...", sSymbolType, tFileInfo(nFile).sFileName)
-                    If nSymbolType = enuSymbolType.enuTypeFutures Then
+                    If nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
                         ' Futures names go through ConvertASCIINameToString so that the {47} and
                         ' {58} codes become "/" and ":" before the symbol is built.
                         CFileDatabase.ParseHistoryUpdateFileFutures(tFileInfo(nFile).sFileName, Date.MinValue, sSymbol)

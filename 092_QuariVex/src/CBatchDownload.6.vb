@@ -524,12 +524,12 @@ Partial Public Class CBatchDownload
         ' only allow for days if over 60 OR the number of quotes is near max(120) or force update.
         'find the total days for all symbol types
         For nSymbolType = 0 To mnNumSymbolTypes - 1
-            If manSymbolType(nSymbolType) <> enuSymbolType.enuNone Then
+            If manSymbolType(nSymbolType) <> enuSymbolType.enuSymbolTypeInvalid Then
                 sSymbolType = modPrilaVikStorage.SymbolTypeDisplayName(manSymbolType(nSymbolType))
                 dLastDate = madLastCompleteDate(nSymbolType) ' this list MUST be in the same order as manSymbolType(nSymbolType) array
                 nDaysForSymbolType = Now.Subtract(dLastDate).Days
                 ' if the symbol-type has been updated today, use the fundamentals date as THE MARKER!
-                If nDaysForSymbolType = 0 And manSymbolType(nSymbolType) = enuSymbolType.enuStock Then
+                If nDaysForSymbolType = 0 And manSymbolType(nSymbolType) = enuSymbolType.enuSymbolTypeStock Then
                     ' for stock: if a download took place today, use the fundamentals download date as lastcomplete date
                     dLastDate = madFundamentalsDate(nSymbolType)
                     nDaysForSymbolType = Now.Subtract(dLastDate).Days
@@ -546,7 +546,7 @@ Partial Public Class CBatchDownload
                 ' set the update history to ALL if the # of archive files is over our MAX allowable amount
                 bUpdateHistoryComplete = mbForceUpdate Or bUpdateHistoryComplete Or nDaysForSymbolType > 60
                 If Not bUpdateHistoryComplete Then
-                    goDBUpdates.GetFileInfo(enuFileType.enuQuotes, "US", _
+                    goDBUpdates.GetFileInfo(enuFileType.enuQuote, "US", _
                                         manSymbolType(nSymbolType), _
                                         New Date(1970, 1, 1), False, Nothing, nTotalFileCount)
                     bUpdateHistoryComplete = nTotalFileCount >= MAX_NUM_QUOTE_FILES + 15

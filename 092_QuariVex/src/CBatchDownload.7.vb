@@ -32,10 +32,10 @@ Partial Public Class CBatchDownload
             End If
             
             'Make sure that we are entitled to futures before downloading the history.
-            If tSymbol.nType = enuSymbolType.ftFutures AndAlso goDBCD.IsDatabaseInstalled("US", enuSymbolType.ftFutures, True) = False Then
+            If tSymbol.nType = enuSymbolType.enuSymbolTypeFuture AndAlso goDBCD.IsDatabaseInstalled("US", enuSymbolType.enuSymbolTypeFuture, True) = False Then
                 If goOmniDataDownload.Connected = False AndAlso goOmniDataDownload.Connect() = False Then
                     Return False
-                ElseIf CType(goOmniDataDownload, CEODNSData).LoginResult.IsEntitledForSymbolType(tSymbol.sCountry, enuSymbolType.ftFutures, False) = False Then
+                ElseIf CType(goOmniDataDownload, CEODNSData).LoginResult.IsEntitledForSymbolType(tSymbol.sCountry, enuSymbolType.enuSymbolTypeFuture, False) = False Then
                     MsgBox(TL("Not entitled for futures."), MsgBoxStyle.Exclamation, TL("OmniData Login"))
                     Return False
                 End If
@@ -212,8 +212,8 @@ Partial Public Class CBatchDownload
         Dim InstallStocksIndexesFunds As Boolean
         Dim InstallFunds As Boolean
         Dim InstallOptionsV2 As Boolean
-        If (nSymbolType = enuSymbolType.ftOptionsV2 And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False)) _
-        OrElse (nSymbolType = enuSymbolType.ftFutures And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False)) _
+        If (nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2 And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False)) _
+        OrElse (nSymbolType = enuSymbolType.enuSymbolTypeFuture And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False)) _
         OrElse LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstall", False) Then
             Return False
         End If
@@ -256,7 +256,7 @@ Partial Public Class CBatchDownload
             End If
         Else
         
-            If nSymbolType = enuSymbolType.ftOptionsV2 Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2 Then
                 sMessage = String.Format(TL("Options2 Modeling Data is {0}.") & vbCrLf _
                                          & TL("Would you like to download and install it now?"), _
                                          TIIf(bOutdated, TL("outdated"), TL("not installed")))
@@ -274,10 +274,10 @@ Partial Public Class CBatchDownload
                 Return False
             End If
             
-            InstallStocksIndexesFunds = nSymbolType = enuSymbolType.ftStock
-            InstallFunds = nSymbolType = enuSymbolType.ftFunds
+            InstallStocksIndexesFunds = nSymbolType = enuSymbolType.enuSymbolTypeStock
+            InstallFunds = nSymbolType = enuSymbolType.enuSymbolTypeFund
             If InstallFunds Then InstallStocksIndexesFunds = True
-            InstallOptionsV2 = nSymbolType = enuSymbolType.ftOptionsV2
+            InstallOptionsV2 = nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2
         End If
         
         InstallHistory(sCountry, nSymbolType, bOutdated, InstallStocksIndexesFunds, InstallFunds, False)
@@ -298,8 +298,8 @@ Partial Public Class CBatchDownload
         Dim InstallStocksIndexesFunds As Boolean
         Dim InstallFunds As Boolean
         Dim InstallOptionsV2 As Boolean
-        If (nSymbolType = enuSymbolType.ftOptionsV2 And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False)) _
-           OrElse (nSymbolType = enuSymbolType.ftFutures And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False)) _
+        If (nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2 And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False)) _
+           OrElse (nSymbolType = enuSymbolType.enuSymbolTypeFuture And LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False)) _
            OrElse LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstall", False) Then
             Return False
         End If
@@ -363,7 +363,7 @@ Partial Public Class CBatchDownload
             End If
 
         Else
-            If nSymbolType = enuSymbolType.ftOptionsV2 Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2 Then
                 sMessage = String.Format(TL("Options2 Modeling Data is {0}.") & vbCrLf _
                                          & TL("Would you like to download and install it now?"), _
                                          TIIf(bOutdated, TL("outdated"), TL("not installed")))
@@ -384,9 +384,9 @@ Partial Public Class CBatchDownload
             'determine if currently installed database is full history; this will save a db complete this round
             bFullHistory = IsFullHistoryInstalled(sCountry, nSymbolType)
             'SYMBOL TYPES
-            InstallStocksIndexesFunds = nSymbolType = enuSymbolType.ftStock
-            InstallFunds = nSymbolType = enuSymbolType.ftFunds
-            InstallOptionsV2 = nSymbolType = enuSymbolType.ftOptionsV2
+            InstallStocksIndexesFunds = nSymbolType = enuSymbolType.enuSymbolTypeStock
+            InstallFunds = nSymbolType = enuSymbolType.enuSymbolTypeFund
+            InstallOptionsV2 = nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2
         End If
         
         'SYMBOL TYPES
@@ -415,7 +415,7 @@ Partial Public Class CBatchDownload
 
         sInstallFile = AppPath & "\Downloads\" & "OmniDataPackage.exe"
         Try
-            If DownloadFile(TIIf(nSymbolType = enuSymbolType.ftOptionsV2, TL("Downloading Options Modeling Data..."), TL("Downloading OmniData History...")), sWEBUrl, sInstallFile) = False Then
+            If DownloadFile(TIIf(nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2, TL("Downloading Options Modeling Data..."), TL("Downloading OmniData History...")), sWEBUrl, sInstallFile) = False Then
                 MsgBox(TL("Failed to download the OmniData install package."), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, TL("OmniData Download Error"))
                 Exit Function
             ElseIf IO.File.Exists(sInstallFile) = False OrElse FileLen(sInstallFile) = 0 Then
@@ -470,15 +470,15 @@ Partial Public Class CBatchDownload
     Private Sub SetHistoryForcedDate(ByVal sCountry As String, ByVal bStocks As Boolean, ByVal bFunds As Boolean, ByVal bOptionablesV2 As Boolean, ByVal bFullInstall As Boolean)
 
         If bStocks Then
-            SetHistoryForcedDate(sCountry, enuSymbolType.ftStock, bFullInstall)
+            SetHistoryForcedDate(sCountry, enuSymbolType.enuSymbolTypeStock, bFullInstall)
         End If
 
         If bFunds Then
-            SetHistoryForcedDate(sCountry, enuSymbolType.ftFunds, bFullInstall)
+            SetHistoryForcedDate(sCountry, enuSymbolType.enuSymbolTypeFund, bFullInstall)
         End If
         
         If bOptionablesV2 Then
-            SetHistoryForcedDate(sCountry, enuSymbolType.ftOptionsV2, bFullInstall)
+            SetHistoryForcedDate(sCountry, enuSymbolType.enuSymbolTypeOptionableEquityV2, bFullInstall)
         End If
 
     End Sub

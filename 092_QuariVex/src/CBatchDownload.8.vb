@@ -234,8 +234,8 @@ Partial Public Class CBatchDownload
                 End If
                 ' Last updated is today's trade date, and last complete and history dates are the
                 ' previous trade date.
-                dbSymbols.LastUpdatedDate = goTradePeriodMgr.DefaultTP(ZenveLor.enuPeriodicity.enuDaily, 1).MakeTradeDate(DateTime.Now)
-                dbSymbols.LastCompleteDate = goTradePeriodMgr.DefaultTP(ZenveLor.enuPeriodicity.enuDaily, 1).PrevTradeDate(DateTime.Now)
+                dbSymbols.LastUpdatedDate = goTradePeriodMgr.DefaultTP(ZenveLor.enuPeriodicity.enuPeriodDaily, 1).MakeTradeDate(DateTime.Now)
+                dbSymbols.LastCompleteDate = goTradePeriodMgr.DefaultTP(ZenveLor.enuPeriodicity.enuPeriodDaily, 1).PrevTradeDate(DateTime.Now)
                 dbSymbols.LastHistDate = dbSymbols.LastCompleteDate
                 dbSymbols.LastHistUpdateDate = Now
                 dbSymbols.JustSetForPartialDownload = True
@@ -341,14 +341,14 @@ Partial Public Class CBatchDownload
         ' The loop is bounded by nNumSymbolTypes, not the array length, because the array may hold
         ' unused trailing slots.
         For nType As Integer = 0 To nNumSymbolTypes - 1
-            If (anSymbolType(nType) = enuSymbolType.enuSymbolTypeCL) Then
+            If (anSymbolType(nType) = enuSymbolType.enuSymbolTypeStock) Then
                 ' Resizes to exactly nNumSymbolTypes + 1 elements, so any slots beyond the count
                 ' are dropped.
                 ReDim Preserve anSymbolType(nNumSymbolTypes)
                 ' Shifts the entries after the match one slot right so NCAN goes directly after
                 ' CL. Example: count 3, [A, CL, B] becomes [A, CL, NCAN, B] with count 4.
                 Array.Copy(anSymbolType, nType + 1, anSymbolType, nType + 2, nNumSymbolTypes - nType - 1)
-                anSymbolType(nType + 1) = enuSymbolType.enuSymbolTypeNCAN
+                anSymbolType(nType + 1) = enuSymbolType.enuSymbolTypeOptionableEquityV2
                 nNumSymbolTypes += 1
                 ' Only the first CL entry gets an NCAN entry after it.
                 Exit For

@@ -152,10 +152,10 @@ Partial Public Class CBatchDownload
 
             ' enuInstallAll checks NASDAQ and SimFutures. AdjustSymbolTypes may still change the
             ' list before the loop.
-            If nSymbolType = enuSymbolType.enuInstallAll Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeInvalid Then
                 ReDim anSymbolType(1)
-                anSymbolType(0) = enuSymbolType.enuNASDAQ
-                anSymbolType(1) = enuSymbolType.enuSimFutures
+                anSymbolType(0) = enuSymbolType.enuSymbolTypeStock
+                anSymbolType(1) = enuSymbolType.enuSymbolTypeFuture
             Else
                 ReDim anSymbolType(0)
                 anSymbolType(0) = nSymbolType
@@ -166,7 +166,7 @@ Partial Public Class CBatchDownload
                     bInstalled = True
                     ' For enuInstallAll, one installed type is enough, so the per-type history
                     ' check is skipped.
-                    If nSymbolType = enuSymbolType.enuInstallAll Then Exit For
+                    If nSymbolType = enuSymbolType.enuSymbolTypeInvalid Then Exit For
                     If Not AllowPartialBatchDownload(anSymbolType(nSymbolIndex)) Then
                         bHistoryInstalled = IsFullHistoryInstalled(sCountry, nSymbolType)
                         If ForceInstallHistory(sCountry, anSymbolType(nSymbolIndex), bHistoryInstalled) Then
@@ -184,8 +184,8 @@ Partial Public Class CBatchDownload
             ' for it.
             If bInstalled Then
                 If goSecurity.AuthorizedOptionsModule2 Then
-                    If Not oLS.IsInstalled(enuSymbolType.enuOptions2, False) Then
-                        CheckInstallSymbolType(sCountry, enuSymbolType.enuOptions2, bUsingOmniDataFeed, False)
+                    If Not oLS.IsInstalled(enuSymbolType.enuSymbolTypeOptionableEquityV2, False) Then
+                        CheckInstallSymbolType(sCountry, enuSymbolType.enuSymbolTypeOptionableEquityV2, bUsingOmniDataFeed, False)
                         mbDataNotInstalledShown = True
                     End If
                 End If
@@ -222,7 +222,7 @@ Partial Public Class CBatchDownload
     Private Function MustCompactHistory(ByVal sCountry As String, ByVal nSymbolTypes As enuSymbolType, ByVal nMargin As Integer) As Boolean
         Dim nOmniScanFiles As Integer
 
-        Call goDBUpdates.GetFileInfo(enuFileType.enuQuoteHistory, "US", nSymbolTypes, #1/1/1970#, False, Nothing, nOmniScanFiles)
+        Call goDBUpdates.GetFileInfo(enuFileType.enuQuote, "US", nSymbolTypes, #1/1/1970#, False, Nothing, nOmniScanFiles)
         ' With MAX_NUM_QUOTE_FILES at 35 and a margin of 15, compaction is due once the "US" quote
         ' history holds 50 or more files.
         Return (nOmniScanFiles >= (MAX_NUM_QUOTE_FILES + nMargin))
@@ -268,7 +268,7 @@ Partial Public Class CBatchDownload
             End If
             ' The symbol is skipped when its type's database is missing. This does not apply to
             ' FL-only downloads, MG symbols or cash balances.
-            If Not goGlobals.DownloadFLSymbolsOnly AndAlso Not modPrilaVikStorage.IsMGSymbol(sSymbol) AndAlso nSymbolType <> enuSymbolType.enuCashBalance AndAlso (goDBCD.IsDatabaseInstalled("US", nSymbolType, True) = False) Then
+            If Not goGlobals.DownloadFLSymbolsOnly AndAlso Not modPrilaVikStorage.IsMGSymbol(sSymbol) AndAlso nSymbolType <> enuSymbolType.enuCashEq AndAlso (goDBCD.IsDatabaseInstalled("US", nSymbolType, True) = False) Then
                 Return False
             Else
                 ' The vendor form of the symbol is used for both the history download and the

@@ -42,7 +42,7 @@ Public Class CCriteriaRuleLibrary
             Get
                 ' The connection object is created on first use and is never reset here.
                 If moDBCriteriaLibrary Is Nothing Then
-                    Dim sDataSource As String = modDataGlobal.goDBCD.GetSymbolsDatabaseName("US", ZenveLor.enuSymbolType.SYMBOL_CRITERIA_LIBRARY)
+                    Dim sDataSource As String = modDataGlobal.goDBCD.GetSymbolsDatabaseName("US", ZenveLor.enuSymbolType.enuSymbolTypeStock)
                     ' The file path comes from the symbols database name for "US" and the
                     ' criteria-library symbol type. Mode=Share Deny None leaves the file open to
                     ' other connections.
@@ -124,7 +124,7 @@ Public Class CCriteriaRuleLibrary
                     ' delimiters.
                     sSQLUpdate = String.Format(sSQL, msSQLCriteriaLibraryTable, modDBUtils.SQLFixup(oCriteriaRule.Name), modDBUtils.SQLFixup(oCriteriaRule.Script), oCriteriaRule.IsEditable, oCriteriaRule.IsViewable, oCriteriaRule.IsDeletable, oCriteriaRule.SymbolCount, modDBUtils.DateFormatToUS(Now))
                     ' Attempt to save the set
-                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.CRITERIA_LIBRARY) Then
+                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.enuSystemList) Then
                         ' An empty name marks the rule as not saved. Nothing has been added to the
                         ' manager or to the collection at this point.
                         oCriteriaRule.Name = ""
@@ -217,7 +217,7 @@ Public Class CCriteriaRuleLibrary
                     ' Only non-TECHNICAL rules are written to the DB
                     Dim sSQL As String = "UPDATE [{0}] SET [Script]='{1}',[LastEdited]=#{2}# WHERE [RuleName]='{3}'"
                     sSQLUpdate = String.Format(sSQL, msSQLCriteriaLibraryTable, modDBUtils.SQLFixup(oCriteriaRule.Script), modDBUtils.DateFormatToUS(Now), modDBUtils.SQLFixup(sRuleName))
-                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.CRITERIA_LIBRARY) Then
+                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.enuSystemList) Then
                         Return False
                     End If
                 End If
@@ -281,7 +281,7 @@ Public Class CCriteriaRuleLibrary
                     ' Flags are written as -1 and 0, the values Jet uses for True and False. The
                     ' WHERE clause uses the old name because the row has not been renamed yet.
                     sSQLUpdate = String.Format(sSQL, msSQLCriteriaLibraryTable, modDBUtils.SQLFixup(oCriteriaRule.Name), modDBUtils.SQLFixup(oCriteriaRule.Script), IIf(oCriteriaRule.IsEditable, -1, 0), IIf(oCriteriaRule.IsViewable, -1, 0), IIf(oCriteriaRule.IsDeletable, -1, 0), oCriteriaRule.SymbolCount, modDBUtils.DateFormatToUS(Now), modDBUtils.SQLFixup(sOldName))
-                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.CRITERIA_LIBRARY) Then
+                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.enuSystemList) Then
                         oCriteriaRule.Name = ""
                         Return False
                     End If
@@ -405,7 +405,7 @@ Public Class CCriteriaRuleLibrary
                     Dim sSQL As String = "UPDATE [{0}] SET [RuleName]='{1}', [Script]='{2}', [LastEdited]=#{3}#WHERE [RuleName]='{4}'"
                     ' The Script column is rewritten from the rule object along with the name.
                     sSQLUpdate = String.Format(sSQL, msSQLCriteriaLibraryTable, modDBUtils.SQLFixup(sNewName), modDBUtils.SQLFixup(oCriteriaRule.Script), modDBUtils.DateFormatToUS(Now), modDBUtils.SQLFixup(sOldName))
-                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.CRITERIA_LIBRARY) Then
+                    If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.enuSystemList) Then
                         Return False
                     End If
                 End If
@@ -503,7 +503,7 @@ Public Class CCriteriaRuleLibrary
                     If Not oCriteriaRule.IsTechnicalRule Then
                         ' Only non-TECHNICAL rules are written to the DB
                         sSQLUpdate = String.Format("DELETE FROM [{0}] WHERE [RuleName]='{1}'", msSQLCriteriaLibraryTable, modDBUtils.SQLFixup(sRuleName))
-                        If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.CRITERIA_LIBRARY) Then
+                        If Not goSymbolListManager.UpdateDBWithListInfo(sSQLUpdate, ZenveLor.IOmniScansList.enuListType.enuSystemList) Then
                             Return False
                         End If
                     End If

@@ -1317,7 +1317,7 @@ Public Class CDistributionConn
                 afPutsIVE = oInput.GetSingleArray(21)
                 afPutsIVAvg = oInput.GetSingleArray(22)
 
-                If nSymbolType = enuSymbolType.enuOption Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeOption Then
                     afCallsVolSum = oInput.GetSingleArray(24)
                     afCallsOISum = oInput.GetSingleArray(26)
                     afPutsVolSum = oInput.GetSingleArray(25)
@@ -1348,7 +1348,7 @@ Public Class CDistributionConn
                     .atHistory(i).tParamsPuts.IVE = afPutsIVE(i)
                     .atHistory(i).tParamsPuts.IVAvg = afPutsIVAvg(i)
 
-                    If nSymbolType = enuSymbolType.enuOption Then
+                    If nSymbolType = enuSymbolType.enuSymbolTypeOption Then
                         .atHistory(i).tParamsCalls.VolSum = afCallsVolSum(i)
                         .atHistory(i).tParamsCalls.OISum = afCallsOISum(i)
                         .atHistory(i).tParamsPuts.VolSum = afPutsVolSum(i)
@@ -1408,7 +1408,7 @@ Public Class CDistributionConn
             .Type = CType(IIf(oResult.bData, enuDataCommand.enuDataUpdate, enuDataCommand.enuSubscriptionsUpdate), enuDataCommand)
             .SetString(0, oResult.sCountry)
             .SetByte(enuFilterType.ftSymbolType, oResult.nSymbolType)
-            If oResult.nSymbolType = enuSymbolType.enuOption AndAlso oResult.dQuotesCompleteDate >= Today.Date Then
+            If oResult.nSymbolType = enuSymbolType.enuSymbolTypeOption AndAlso oResult.dQuotesCompleteDate >= Today.Date Then
                 If (Now.TimeOfDay < New TimeSpan(17, 15, 0)) Then
                     .SetDate(enuFilterType.ftQuotesDate, oResult.dQuotesCompleteDate.AddDays(-1))
                 Else

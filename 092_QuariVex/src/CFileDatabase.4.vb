@@ -235,7 +235,7 @@ Partial Public Class CFileDatabase
             sCurrTicker = dtrCurrRow.Item("MGTICKER")
             ' The symbol type is derived from the ticker alone: MGINDEX when IsMGSymbol matches,
             ' and nenUSStock otherwise.
-            nSymbolType = CType(IIf(IsMGSymbol(sCurrTicker), enuSymbolType.MGINDEX, enuSymbolType.nenUSStock), enuSymbolType)
+            nSymbolType = CType(IIf(IsMGSymbol(sCurrTicker), enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeStock), enuSymbolType)
 
             ' A ticker is written only on its second row: the first row arms
             ' bDoAnotherRecordExists and the second row is compared with it. A ticker with a
@@ -297,7 +297,7 @@ Partial Public Class CFileDatabase
 
         ' nenUSNone as the forced symbol type applies the forced columns to every symbol type. Any
         ' other value applies them only to symbols of that type.
-        If ((nForceSymbolType = enuSymbolType.nenUSNone) OrElse (nForceSymbolType = nCurrSymbolType)) AndAlso _
+        If ((nForceSymbolType = enuSymbolType.enuSymbolTypeInvalid) OrElse (nForceSymbolType = nCurrSymbolType)) AndAlso _
                     (Array.IndexOf(asForceColumnUpdate, sCurrFieldName) >= 0) Then
             Return True
         End If
@@ -362,10 +362,10 @@ Partial Public Class CFileDatabase
                 dtUSFunRows = oServerDB.GetDataTable(sSelect, sKey)
 
                 'insert new info
-                SaveFundamentals("US", enuSymbolType.nenUSStock, dUpdateDate, dLastUpdate, dtUSFunRows, asForcedUpdateColumn, nForceSymbolType)
+                SaveFundamentals("US", enuSymbolType.enuSymbolTypeStock, dUpdateDate, dLastUpdate, dtUSFunRows, asForcedUpdateColumn, nForceSymbolType)
                 dtUSFunRows.Dispose()
 
-                sFileName = GetFundamentalsFileName("US", enuSymbolType.nenUSStock, dLastUpdate)
+                sFileName = GetFundamentalsFileName("US", enuSymbolType.enuSymbolTypeStock, dLastUpdate)
 
                 sQuery = String.Format("INSERT INTO [FundamentalUpdates] ([LastUpdate],[DatePosted],[FileName]) VALUES ('{0}','{1}','{2}')" _
                                             , dLastUpdate, dUpdateDate, Replace(sFileName, "'", "''"))

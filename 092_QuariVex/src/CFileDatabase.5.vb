@@ -670,7 +670,7 @@ Partial Public Class CFileDatabase
 		
 		' The funds-group filter is pushed to the database just before a funds query and is not
 		' set for other types.
-		If nType = enuSymbolType.enuFunds Then
+		If nType = enuSymbolType.enuSymbolTypeFund Then
             oClientDatabase.FundsGroups = mnFundsGroups
         End If
 		

@@ -804,9 +804,9 @@ Partial Public Class CFileDatabase
             ' All symbols that begin with $ are INDICES
             ' All symbols that begin with MG followed by a digit are FUTURES
             If tInfo.tSymbol.sSymbol.Chars(0) = "$" Then
-                tInfo.tSymbol.nType = enuSymbolType.enuIndex
+                tInfo.tSymbol.nType = enuSymbolType.enuSymbolTypeIndex
             ElseIf (tInfo.tSymbol.sSymbol.Length > 2) AndAlso (tInfo.tSymbol.sSymbol.Substring(0, 2).ToUpper = "MG" AndAlso Char.IsDigit(tInfo.tSymbol.sSymbol.Chars(2))) Then
-                tInfo.tSymbol.nType = enuSymbolType.enuFuture
+                tInfo.tSymbol.nType = enuSymbolType.enuSymbolTypeFuture
             End If
 
             tInfo.sFile = sFile

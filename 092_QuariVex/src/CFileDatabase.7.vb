@@ -239,7 +239,7 @@ Partial Public Class CFileDatabase
 
     ' For bonds only the part after ":" or after its encoded form "{58}" (four characters) picks
     ' the subfolder, e.g. "X:123" goes under "1".
-    If tSymbol.nType = enuSymbolType.enuBonds Then
+    If tSymbol.nType = enuSymbolType.enuCorp Then
 
       'Get symbols with CUSIP and SecurityId format
       nPos = tSymbol.sSymbol.IndexOf(":")

@@ -12,8 +12,8 @@ Partial Public Class CFileDatabase
     Public Function GetSymbolsDatabase(ByVal sCountry As String, ByVal nType As enuSymbolType) As CClientDatabase
         ' ETF and international ETF symbols share the stocks database. Returns Nothing when the
         ' type is not in manAllTypes, and every wrapper below then does nothing or returns 0.
-        If nType = enuSymbolType.enuETF Or nType = enuSymbolType.enuInternationalETF Then
-            nType = enuSymbolType.enuStocks
+        If nType = enuSymbolType.enuSymbolTypeStock Or nType = enuSymbolType.enuSymbolTypeStock Then
+            nType = enuSymbolType.enuSymbolTypeStock
         End If
         Dim nIndex As Integer
         For nIndex = 0 To manAllTypes.Length - 1

@@ -114,11 +114,11 @@ Partial Public Class CFileDatabase
 		' The calls of AllTypes return all the symbols types used by OT except SubscriptionTypes,
 		' and the CFileDatabase object handles subscriptions differently.
 		ReDim manAllTypes(4)
-		manAllTypes(0) = enuSymbolType.stStockLocal
-		manAllTypes(1) = enuSymbolType.stIndex
-		manAllTypes(2) = enuSymbolType.stFund
-		manAllTypes(3) = enuSymbolType.stUtility
-		manAllTypes(4) = enuSymbolType.stIndicator
+		manAllTypes(0) = enuSymbolType.enuSymbolTypeStock
+		manAllTypes(1) = enuSymbolType.enuSymbolTypeIndex
+		manAllTypes(2) = enuSymbolType.enuSymbolTypeFund
+		manAllTypes(3) = enuSymbolType.enuSymbolTypeFuture
+		manAllTypes(4) = enuSymbolType.enuSymbolTypeIndex
 		' Same parallel sizing, with five entries for the five types.
 		ReDim madbSymbols(manAllTypes.Length - 1)
 	End Sub
@@ -158,7 +158,7 @@ Partial Public Class CFileDatabase
 		' and dividend files.
 		For nType = 0 To manAllTypes.Length - 1
 			' keep locked files open for speed, except for some types
-			If (manAllTypes(nType) <> enuSymbolType.stFund AndAlso manAllTypes(nType) <> enuSymbolType.stSubscriptions AndAlso manAllTypes(nType) <> enuSymbolType.stIndicator) Then
+			If (manAllTypes(nType) <> enuSymbolType.enuSymbolTypeFund AndAlso manAllTypes(nType) <> enuSymbolType.enuSymbolTypeInvalid AndAlso manAllTypes(nType) <> enuSymbolType.enuSymbolTypeIndex) Then
 				bOpenSymbolObjects = True
 			Else
 				bOpenSymbolObjects = False

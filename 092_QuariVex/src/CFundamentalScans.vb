@@ -466,19 +466,19 @@ Public Class CFundamentalScans
             ' Short columns are reported as integer. Any type not listed, such as Decimal, throws.
             Select Case dcColumn.DataType
                 Case GetType(DateTime)
-                    Return enuFieldType.eftDateTime
+                    Return enuFieldType.enuFieldTypeDate
                 Case GetType(Boolean)
-                    Return enuFieldType.eftBoolean
+                    Return enuFieldType.enuFieldTypeBoolean
                 Case GetType(String)
-                    Return enuFieldType.eftString
+                    Return enuFieldType.enuFieldTypeString
                 Case GetType(Integer)
-                    Return enuFieldType.eftInteger
+                    Return enuFieldType.enuFieldTypeLong
                 Case GetType(Single)
-                    Return enuFieldType.eftSingle
+                    Return enuFieldType.enuFieldTypeSingle
                 Case GetType(Double)
-                    Return enuFieldType.eftDouble
+                    Return enuFieldType.enuFieldTypeDouble
                 Case GetType(Short)
-                    Return enuFieldType.eftInteger
+                    Return enuFieldType.enuFieldTypeLong
                 Case Else
                     Throw New ApplicationException(String.Format("Column type not handled: {0}", dcColumn.DataType))
             End Select
@@ -546,7 +546,7 @@ Public Class CFundamentalScans
                     ' two characters are .A, .B or .C are left out. The count at 502 and the
                     ' reader at 507 must keep this same filter so that nTotRows matches the rows
                     ' read.
-                    sWhere = " WHERE ([" & tField.sAbbreviation & "] IS NOT NULL AND [Type]=" & NumericToUS(enuSymbolType.eSymbolTypeStock) & " AND Right(Symbol,2) NOT IN ('.A','.B','.C'))"
+                    sWhere = " WHERE ([" & tField.sAbbreviation & "] IS NOT NULL AND [Type]=" & NumericToUS(enuSymbolType.enuSymbolTypeStock) & " AND Right(Symbol,2) NOT IN ('.A','.B','.C'))"
 
                     nTotRows = CInt(.ExecuteScalar("SELECT Count([" & tField.sAbbreviation & "]) FROM SYMBOLS " & sWhere))
                     If nTotRows = 0 Then

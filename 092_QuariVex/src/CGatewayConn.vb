@@ -129,7 +129,7 @@ Public Class CGatewayConn
             ' ETN, ADR and REIT are checked as stocks.
             If nSymbolType = enuSymbolType.enuETN OrElse nSymbolType = enuSymbolType.enuADR _
                     OrElse nSymbolType = enuSymbolType.enuREIT Then
-                nSymbolType = enuSymbolType.enuStock
+                nSymbolType = enuSymbolType.enuSymbolTypeStock
             End If
 
             Dim oItems() As modEntitlementsUtils.TypeEntitlementItem, nNumItems As Int32
@@ -477,11 +477,11 @@ Public Class CGatewayConn
 
                     ' These global flags are always evaluated for the US country, whatever mode is
                     ' logging in.
-                    goGlobals.EntitledForOptions = .IsEntitledForOptions("US", enuSymbolType.enuOption)
-                    goGlobals.EntitledForOmniDataDelayed = .IsEntitledForOmniDataDelayed("US", enuSymbolType.enuStock)
+                    goGlobals.EntitledForOptions = .IsEntitledForOptions("US", enuSymbolType.enuSymbolTypeOption)
+                    goGlobals.EntitledForOmniDataDelayed = .IsEntitledForOmniDataDelayed("US", enuSymbolType.enuSymbolTypeStock)
 
-                    goGlobals.TradeViewFeature = .IsEntitledForTradeView("US", enuSymbolType.enuStock)
-                    goGlobals.EntitledForStrategyUpload = .IsEntitledForStrategyUpload("US", enuSymbolType.enuStock)
+                    goGlobals.TradeViewFeature = .IsEntitledForTradeView("US", enuSymbolType.enuSymbolTypeStock)
+                    goGlobals.EntitledForStrategyUpload = .IsEntitledForStrategyUpload("US", enuSymbolType.enuSymbolTypeStock)
                 End With
                 modOTError.Log("{0}: Successfully connected to the Gateway server ({1}). Entitled for Options={2}, OmniData Delayed={3}", _
                                nEODMode, moConnection.RemoteHost, goGlobals.EntitledForOptions, goGlobals.EntitledForOmniDataDelayed)

@@ -419,15 +419,15 @@ Imports VelnoMex
         ' Each caption and type index is also the column index in avInfo below. Adding a field
         ' means changing all three together and raising nNumFields.
         ReDim asCaption(nNumFields - 1), anType(nNumFields - 1)
-        asCaption(0) = "Symbol" : anType(0) = enuFieldType.vbText
-        asCaption(1) = "Name" : anType(1) = enuFieldType.vbText
-        asCaption(2) = "Start Date" : anType(2) = enuFieldType.vbDate
-        asCaption(3) = "End Date" : anType(3) = enuFieldType.vbDate
-        asCaption(4) = "Last Price" : anType(4) = enuFieldType.vbSingle
-        asCaption(5) = "Volume" : anType(5) = enuFieldType.vbSingle
-        asCaption(6) = "Beta" : anType(6) = enuFieldType.vbSingle
-        asCaption(7) = "Optionable" : anType(7) = enuFieldType.vbBoolean
-        asCaption(8) = "Inverse Symbol" : anType(8) = enuFieldType.vbText
+        asCaption(0) = "Symbol" : anType(0) = enuFieldType.enuFieldTypeString
+        asCaption(1) = "Name" : anType(1) = enuFieldType.enuFieldTypeString
+        asCaption(2) = "Start Date" : anType(2) = enuFieldType.enuFieldTypeDate
+        asCaption(3) = "End Date" : anType(3) = enuFieldType.enuFieldTypeDate
+        asCaption(4) = "Last Price" : anType(4) = enuFieldType.enuFieldTypeSingle
+        asCaption(5) = "Volume" : anType(5) = enuFieldType.enuFieldTypeSingle
+        asCaption(6) = "Beta" : anType(6) = enuFieldType.enuFieldTypeSingle
+        asCaption(7) = "Optionable" : anType(7) = enuFieldType.enuFieldTypeBoolean
+        asCaption(8) = "Inverse Symbol" : anType(8) = enuFieldType.enuFieldTypeString
 
         'Returning the Symbol Information
         ReDim avInfo(0 To nNumSymbols - 1, 0 To nNumFields - 1)

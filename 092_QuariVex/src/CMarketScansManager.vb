@@ -58,7 +58,7 @@ Public Class CMarketScansManager
         Public Sub New(ByVal sFolderId As String, ByVal sListName As String, ByVal sListId As String)
             MyBase.New(sListName, sFolderId)
             Me.ListID = sListId
-            SetDefaultProperties(IOmniScansList.enuListType.eMarketScansList)
+            SetDefaultProperties(IOmniScansList.enuListType.enuSystemList)
         End Sub
 
         Public Sub LoadSymbols(ByVal sFile As String)

@@ -185,19 +185,19 @@ Public Structure TypeSymbol
         Try
             Select Case Char.ToUpper(cSymbolType)
                 Case "S"c
-                    CharToSymbolType = enuSymbolType.enuSTStock
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeStock
                 Case "I"c
-                    CharToSymbolType = enuSymbolType.enuSTIndex
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeIndex
                 Case "M"c
-                    CharToSymbolType = enuSymbolType.enuSTMutualFund
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeFund
                 Case "F"c
-                    CharToSymbolType = enuSymbolType.enuSTFuture
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeFuture
                 Case "G"c
-                    CharToSymbolType = enuSymbolType.enuSTBond
+                    CharToSymbolType = enuSymbolType.enuCorp
                 Case "O"c
-                    CharToSymbolType = enuSymbolType.enuSTOption
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeOption
                 Case "X"c
-                    CharToSymbolType = enuSymbolType.enuSTForex
+                    CharToSymbolType = enuSymbolType.enuSymbolTypeForex
 
                 Case Else
                     Throw New CNSException(enuNSError.enuInvalidArgument, "Invalid symbol type character")
@@ -215,19 +215,19 @@ Public Structure TypeSymbol
 
         Try
             Select Case nSymbolType
-                Case enuSymbolType.enuSTStock
+                Case enuSymbolType.enuSymbolTypeStock
                     SymbolTypeToChar = "S"c
-                Case enuSymbolType.enuSTIndex
+                Case enuSymbolType.enuSymbolTypeIndex
                     SymbolTypeToChar = "I"c
-                Case enuSymbolType.enuSTMutualFund
+                Case enuSymbolType.enuSymbolTypeFund
                     SymbolTypeToChar = "M"c
-                Case enuSymbolType.enuSTFuture
+                Case enuSymbolType.enuSymbolTypeFuture
                     SymbolTypeToChar = "F"c
-                Case enuSymbolType.enuSTBond
+                Case enuSymbolType.enuCorp
                     SymbolTypeToChar = "G"c
-                Case enuSymbolType.enuSTOption
+                Case enuSymbolType.enuSymbolTypeOption
                     SymbolTypeToChar = "O"c
-                Case enuSymbolType.enuSTForex
+                Case enuSymbolType.enuSymbolTypeForex
                     SymbolTypeToChar = "X"c
                 Case Else
                     Throw New CNSException(enuNSError.enuInvalidArgument, "Invalid symbol type enumeration value")
@@ -328,7 +328,7 @@ Public Structure TypeSymbol
         Try
             ' Nothing or a string without markers yields the stock class alone; markers add
             ' flags on top of it.
-            Dim nSymClass As enuSymbolClass = enuSymbolClass.enuSCStock ' default to stock class alone
+            Dim nSymClass As enuSymbolClass = enuSymbolClass.enuDefault ' default to stock class alone
             If sClass IsNot Nothing Then
                 ' Upper-casing makes "~grp~" and "~etf~" match too; sClass is ByVal, so the
                 ' caller's string is unchanged.
@@ -336,10 +336,10 @@ Public Structure TypeSymbol
 
                 ' Both markers may appear, giving stock, group and ETF flags together.
                 If sClass.IndexOf("~GRP~") >= 0 Then
-                    nSymClass = nSymClass Or enuSymbolClass.enuSCGroup
+                    nSymClass = nSymClass Or enuSymbolClass.enuGroup
                 End If
                 If sClass.IndexOf("~ETF~") >= 0 Then   ' test for the ETF class
-                    nSymClass = nSymClass Or enuSymbolClass.enuSCETF
+                    nSymClass = nSymClass Or enuSymbolClass.enuETF
                 End If
             End If
 

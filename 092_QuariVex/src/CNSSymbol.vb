@@ -116,11 +116,11 @@ Public Class CNSSymbol
 			' "$" is checked before "." so a symbol is never given both types.
 			If sSymbol.StartsWith("$") Then
 				
-				Return enuSymbolType.knSTIndex
+				Return enuSymbolType.enuSymbolTypeIndex
 				
 			ElseIf sSymbol.StartsWith(".") Then
 				
-				Return enuSymbolType.knSTIndicator
+				Return enuSymbolType.enuSymbolTypeIndex
 				
 			Else
 				

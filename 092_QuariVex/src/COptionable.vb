@@ -919,11 +919,11 @@ Public Class COptionable
       ' * stock amount. E.g, the current stock price changes by $3, use
       ' * OTM = $1,$2, $3.
       ' ***********************************************************
-      If nMoneyOffsetUnit = IOptionable.enuMoneyOffset.offsetAbsolute Then
+      If nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuPoints Then
          ' * Move grid to the right by the increment-by value.
          nOffset = TIIf(bITM, fAmount, -fAmount)
-      ElseIf nMoneyOffsetUnit = IOptionable.enuMoneyOffset.offsetPercentage OrElse _
-         nMoneyOffsetUnit = IOptionable.enuMoneyOffset.offsetPercentageAndContinuous Then
+      ElseIf nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuStrike OrElse _
+         nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuATR Then
 
          ' * Move grid by percentage step below stock price.
          fStockPrice = fStockPrice + (TIIf(bCall, (-1), 1) * CInt(TIIf(bITM, fAmount, -fAmount)))
@@ -935,8 +935,8 @@ Public Class COptionable
       ' Past dates and the data-building modes never read the live chain. They always get a
       ' synthetic contract, or Nothing if it cannot be built.
       If dDate.Date < Now.Date OrElse _
-         goGlobals.Mode = enuMode.ModeBuildData OrElse _
-         goGlobals.Mode = enuMode.ModeBuildDataPostProcess Then
+         goGlobals.Mode = enuMode.AUTO_MODE OrElse _
+         goGlobals.Mode = enuMode.AUTO_MODE Then
 
          oBaseContract = New COptionContract
          If BuildHistoricalContract( _
@@ -969,8 +969,8 @@ Public Class COptionable
       ' * Don't bother with Volume or OI sorting. Everything comes
       ' * down to Date, then Strike or distance from underlying.
       ' ***********************************************************
-      If mnSortField <> IOptionable.enuSortingField.SortingFieldDistancePrice AndAlso _
-         mnSortField <> IOptionable.enuSortingField.SortingFieldDateStrikePrice Then
+      If mnSortField <> IOptionable.enuSortingField.InTheMoney AndAlso _
+         mnSortField <> IOptionable.enuSortingField.[Default] Then
          Return Nothing
       End If
 
@@ -1044,7 +1044,7 @@ Public Class COptionable
             ' * If the sort field is not Date before Strike (e.g. OI) and this
             ' * is a Put option chain then the list in the group must be reversed
             ' * because it wouldd not have been flipped in sort field changes.
-            If mnSortField = IOptionable.enuSortingField.SortingFieldDateStrikePrice AndAlso Not bCall Then
+            If mnSortField = IOptionable.enuSortingField.[Default] AndAlso Not bCall Then
                ' The group is copied before it is reversed, because reversing in place would flip
                ' the cached group that every later caller reads.
                ReDim aoChain(oSortedChain.Values(nBaseStockIndex + nMonthIncrement).Length - 1)
@@ -1065,7 +1065,7 @@ Public Class COptionable
             ' * If the sort field is not Date before Strike (e.g. OI) and this
             ' * is a Put option chain then the list in the group must be reversed
             ' * because it wouldd not have been flipped in sort field changes.
-            If mnSortField = IOptionable.enuSortingField.SortingFieldDateStrikePrice AndAlso Not bCall Then
+            If mnSortField = IOptionable.enuSortingField.[Default] AndAlso Not bCall Then
                ReDim aoChain(oSortedChain.Values(nMonthIncrement).Length - 1)
                Array.Copy(oSortedChain.Values(nMonthIncrement), aoChain, aoChain.Length)
                Array.Reverse(aoChain)
@@ -1198,7 +1198,7 @@ Public Class COptionable
 
          ' Real-time mode reads only the live chains. The build modes read the historical chains
          ' and synthesize on a miss. Every other mode gets Nothing.
-         If goGlobals.Mode = enuMode.ModeRealTime Then
+         If goGlobals.Mode = enuMode.REAL_MODE Then
 
             ' *********************************************************
             ' * Check the live or last live chains. If it isn't in there, then
@@ -1214,8 +1214,8 @@ Public Class COptionable
 
             End SyncLock
 
-         ElseIf goGlobals.Mode = enuMode.ModeBuildDataPostProcess OrElse _
-            goGlobals.Mode = enuMode.ModeBuildData Then
+         ElseIf goGlobals.Mode = enuMode.AUTO_MODE OrElse _
+            goGlobals.Mode = enuMode.AUTO_MODE Then
 
             Return GetHistOptionContract(sOptionContractSymbol)
 
@@ -2094,9 +2094,9 @@ Public Class COptionable
    Private Function GetComparer(ByVal fStock As Single) As IComparer
 
       Select Case mnSortField
-         Case IOptionable.enuSortingField.SortingFieldDateStrikePrice
+         Case IOptionable.enuSortingField.[Default]
             Return New COptionContractDateStrikeComparer
-         Case IOptionable.enuSortingField.SortingFieldDistancePrice
+         Case IOptionable.enuSortingField.InTheMoney
             Return New COptionContractITMComparer(fStock)
          Case Else
             Return Nothing

@@ -73,7 +73,7 @@ Public Class COptionsDataManager
             Dim oDBOptionV1 As CClientDatabase
             If goSecurity.AuthorizedOptionsModule2() Then
 
-                oDBOptionV1 = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuOptionableTwo)
+                oDBOptionV1 = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOptionableEquityV2)
 
                 If oDBOptionV1 Is Nothing Then
                     modOTError.Log("Optionable V2 database not installed")
@@ -84,7 +84,7 @@ Public Class COptionsDataManager
                     Exit Sub
                 End If
             Else
-                oDBOptionV1 = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuOptions)
+                oDBOptionV1 = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOption)
 
                 ' In this branch an outdated version is only logged, and the method goes on.
                 If oDBOptionV1.DatabaseVersion < moDbVersionRequired Then
@@ -165,15 +165,15 @@ Public Class COptionsDataManager
 
                 ' The V2 database is looked up for "US" here. When it is missing or invalid,
                 ' the options database for sCountry is used.
-                oDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuOptionableTwo)
+                oDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOptionableEquityV2)
                 If Not IsValidOptionableV2DB(oDB) Then
 
-                    oDB = goDBCD.GetSymbolsDatabase(sCountry, enuSymbolType.enuOptions)
+                    oDB = goDBCD.GetSymbolsDatabase(sCountry, enuSymbolType.enuSymbolTypeOption)
 
                 End If
             Else
 
-                oDB = goDBCD.GetSymbolsDatabase(sCountry, enuSymbolType.enuOptions)
+                oDB = goDBCD.GetSymbolsDatabase(sCountry, enuSymbolType.enuSymbolTypeOption)
             End If
 
             ' SupportsOptions is read from the database only when it passes the V2 checks.
@@ -186,7 +186,7 @@ Public Class COptionsDataManager
 
             ' Chain files are located by a symbol type that depends on authorization. History
             ' always uses enuOptionableTwo.
-            uSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, IIf(goSecurity.AuthorizedOptionsModule2(), enuSymbolType.enuOptionableTwo, enuSymbolType.enuOptionable))
+            uSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, IIf(goSecurity.AuthorizedOptionsModule2(), enuSymbolType.enuSymbolTypeOptionableEquityV2, enuSymbolType.enuSymbolTypeOptionableEquity))
 
             LoadOptionableChain(oOptionable, uSymbol)
             LoadOptionableHistory(oOptionable)
@@ -405,7 +405,7 @@ Public Class COptionsDataManager
             'create new optionable object
             oRealOptionable = New COptionable(sSymbol, sCountry, sExchange)
 
-            tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, IIf(goSecurity.AuthorizedOptionsModule2(), enuSymbolType.enuOptionableTwo, enuSymbolType.enuOptionable))
+            tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, IIf(goSecurity.AuthorizedOptionsModule2(), enuSymbolType.enuSymbolTypeOptionableEquityV2, enuSymbolType.enuSymbolTypeOptionableEquity))
 
             'Configuration item 788
             If bChain Then
@@ -601,17 +601,17 @@ Public Class COptionsDataManager
                 ' Here the V2 database is looked up for the symbol's own country, and the
                 ' options database is used when that one is not valid.
                 If goSecurity.AuthorizedOptionsModule2() Then
-                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuOptionableTwo)
+                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOptionableEquityV2)
 
                     If Not IsValidOptionableV2DB(oDB) Then
                         'Fall back to the options database
 
-                        oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuOptions)
+                        oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOption)
 
                     End If
                 Else
 
-                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuOptions)
+                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOption)
                 End If
 
 
@@ -869,9 +869,9 @@ Public Class COptionsDataManager
                 Dim bSymbols(0) As Boolean
 
                 If goSecurity.AuthorizedOptionsModule2() Then
-                    nDataTypes(0) = enuSymbolType.enuOptionableTwo
+                    nDataTypes(0) = enuSymbolType.enuSymbolTypeOptionableEquityV2
                 Else
-                    nDataTypes(0) = enuSymbolType.enuOptionable
+                    nDataTypes(0) = enuSymbolType.enuSymbolTypeOptionableEquity
                 End If
 
                 ' Exit Function returns False and leaves mbUpdatedOptionsData unset, so a
@@ -950,7 +950,7 @@ Public Class COptionsDataManager
     ''' Records are added between BeginAddHistory and EndAddHistory.
     ''' </summary>
     Friend Shared Function LoadOptionableHistory(oOptionable As COptionable) As Boolean
-        Dim tSymbol As New TypeSymbol(oOptionable.Symbol, oOptionable.Country, oOptionable.Exchange, enuSymbolType.enuOptionableTwo)
+        Dim tSymbol As New TypeSymbol(oOptionable.Symbol, oOptionable.Country, oOptionable.Exchange, enuSymbolType.enuSymbolTypeOptionableEquityV2)
         Dim tHistory() As TypeBar
         Dim nIndex As Integer
         Dim nCount As Integer

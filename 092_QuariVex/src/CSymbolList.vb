@@ -467,15 +467,15 @@ Imports VTVBA110
                 ' Types not listed, such as pair trader and OmniVest, get no prefix, so the result
                 ' is the bare ID.
                 Select Case ListType
-                    Case enuListType.enuTypeSystem
+                    Case enuListType.enuSystemList
                         sPrefix = "SysList"
-                    Case enuListType.enuTypeUser
+                    Case enuListType.enuCustomList
                         sPrefix = "CustList"
-                    Case enuListType.enuTypeIG
+                    Case enuListType.enuIndustryGroupList
                         sPrefix = "IGList"
-                    Case enuListType.enuTypeCustomGroup
+                    Case enuListType.enuCustomGroup
                         sPrefix = "CustGroup"
-                    Case enuListType.enuTypeStatic
+                    Case enuListType.enuStaticSymbolList
                         sPrefix = "StatList"
                 End Select
                 Return sPrefix & msListID
@@ -903,7 +903,7 @@ Imports VTVBA110
             Dim sCurrentError As String = String.Empty
             Try
 
-                Return (ListType = enuListType.enuTypeStatic)
+                Return (ListType = enuListType.enuStaticSymbolList)
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurrentError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
@@ -917,7 +917,7 @@ Imports VTVBA110
             Dim sCurrentError As String = String.Empty
             Try
 
-                Return (ListType = enuListType.enuTypeCustomGroup)
+                Return (ListType = enuListType.enuCustomGroup)
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurrentError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
@@ -931,7 +931,7 @@ Imports VTVBA110
             Dim sCurrentError As String = String.Empty
             Try
 
-                Return (ListType = enuListType.enuTypePairTrader)
+                Return (ListType = enuListType.enuPairTrader)
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurrentError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
@@ -945,7 +945,7 @@ Imports VTVBA110
             Dim sCurrentError As String = String.Empty
             Try
 
-                Return (ListType = enuListType.enuTypeOmniVest)
+                Return (ListType = enuListType.enuOmniVest)
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurrentError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurrentError, False)
@@ -1053,7 +1053,7 @@ Imports VTVBA110
             Try
 
                 For Each oList As CSymbolList In StartLists
-                    If oList.ListType <> enuListType.enuTypeUser AndAlso oList.ListType <> enuListType.enuTypeSystem Then Return True
+                    If oList.ListType <> enuListType.enuCustomList AndAlso oList.ListType <> enuListType.enuSystemList Then Return True
                 Next
                 Return False
 
@@ -1723,7 +1723,7 @@ Imports VTVBA110
                     End If
                     ' Dynamic scan lists save rule formulas as enuScan, other lists as
                     ' enuFloatArray. The rule index in the name is 1-based.
-                    goTechnicalScans.SaveFormulaToVBAPath(ListFileName, If(mbDynamicScanList, CTechnicalScans.enuScanFormulaType.enuScan, CTechnicalScans.enuScanFormulaType.enuFloatArray), ListFileName & "_" & (i + 1).ToString, strTechnicalFormula)
+                    goTechnicalScans.SaveFormulaToVBAPath(ListFileName, If(mbDynamicScanList, CTechnicalScans.enuScanFormulaType.enuBoolArray, CTechnicalScans.enuScanFormulaType.enuFloatArray), ListFileName & "_" & (i + 1).ToString, strTechnicalFormula)
                 Else
                     ' Parse errors from fundamental rules land in the same sErrors string as the
                     ' technical compile errors.
@@ -2512,18 +2512,18 @@ Imports VTVBA110
             ' system lists share the system defaults. OmniVest has its own public method; any
             ' other type changes nothing here.
             Select Case nListType
-                Case enuListType.enuTypePairTrader
+                Case enuListType.enuPairTrader
                     SetDefaultCustomListProperties()
-                    Me.ListType = enuListType.enuTypePairTrader
-                Case enuListType.enuTypeUser
+                    Me.ListType = enuListType.enuPairTrader
+                Case enuListType.enuCustomList
                     SetDefaultCustomListProperties()
-                Case enuListType.enuTypeIG
+                Case enuListType.enuIndustryGroupList
                     SetDefaultSystemListProperties()
-                Case enuListType.enuTypeSystem
+                Case enuListType.enuSystemList
                     SetDefaultSystemListProperties()
-                Case enuListType.enuTypeStatic
+                Case enuListType.enuStaticSymbolList
                     SetDefaultStaticListProperties()
-                Case enuListType.enuTypeCustomGroup
+                Case enuListType.enuCustomGroup
                     SetDefaultGroupListProperties()
             End Select
 
@@ -2571,13 +2571,13 @@ Imports VTVBA110
                             Return False
                         End If
                     Case enuTimeframeFilter.enuAllEndOfDay
-                        If oRule.Timeframe.Periodicity <> enuPeriodicity.nPeriodicityDaily AndAlso oRule.Timeframe.Periodicity <> enuPeriodicity.nPeriodicitySnapshot Then
+                        If oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodDaily AndAlso oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodAll Then
                             bRet = True
                         ElseIf bOnlyThisTimeframe Then
                             Return False
                         End If
                     Case enuTimeframeFilter.enuAllIntraday
-                        If oRule.Timeframe.Periodicity = enuPeriodicity.nPeriodicityDaily OrElse oRule.Timeframe.Periodicity = enuPeriodicity.nPeriodicitySnapshot Then
+                        If oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodDaily OrElse oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodAll Then
                             bRet = True
                         ElseIf bOnlyThisTimeframe Then
                             Return False
@@ -2601,7 +2601,7 @@ Imports VTVBA110
             For i As Integer = 0 To CriteriaRules.Count - 1
                 oRule = CriteriaRules(i)
 
-                If oRule.TradingSession = enuTradingSession.enuTradingSessionPost OrElse oRule.TradingSession = enuTradingSession.enuTradingSessionPre Then
+                If oRule.TradingSession = enuTradingSession.enuPostMarket OrElse oRule.TradingSession = enuTradingSession.enuPreMarket Then
                     Return True
                 End If
             Next
@@ -2623,7 +2623,7 @@ Imports VTVBA110
             For i As Integer = 0 To CriteriaRules.Count - 1
                 oRule = CriteriaRules(i)
 
-                If oRule.TradingSession <> enuTradingSession.enuTradingSessionPost AndAlso oRule.TradingSession <> enuTradingSession.enuTradingSessionPre Then
+                If oRule.TradingSession <> enuTradingSession.enuPostMarket AndAlso oRule.TradingSession <> enuTradingSession.enuPreMarket Then
                     Return False
                 End If
             Next
@@ -2675,7 +2675,7 @@ Imports VTVBA110
         Me.BasedOn = "M"
         Me.IsViewable = True
 
-        Me.ListType = enuListType.enuTypeUser
+        Me.ListType = enuListType.enuCustomList
 
         Me.Count = 0
         Me.Description = Me.ListName
@@ -2724,7 +2724,7 @@ Imports VTVBA110
         ' F keeps system lists analyzable.
         Me.BasedOn = "F"
 
-        Me.ListType = enuListType.enuTypeSystem
+        Me.ListType = enuListType.enuSystemList
 
         Me.Count = 0
         Me.Description = Me.ListName
@@ -2755,7 +2755,7 @@ Imports VTVBA110
 
             Me.BasedOn = "U"
 
-            Me.ListType = enuListType.enuTypeOmniVest
+            Me.ListType = enuListType.enuOmniVest
 
             Me.Count = 0
             Me.Description = Me.ListName
@@ -2792,7 +2792,7 @@ Imports VTVBA110
 
         Me.BasedOn = "M"
 
-        Me.ListType = enuListType.enuTypeSystem
+        Me.ListType = enuListType.enuSystemList
 
         Me.Count = 0
         Me.Description = Me.ListName
@@ -2821,7 +2821,7 @@ Imports VTVBA110
         'Might be based on Leaders or Laggards, but can't be both
         Me.BasedOn = "U"
 
-        Me.ListType = enuListType.enuTypeStatic
+        Me.ListType = enuListType.enuStaticSymbolList
 
         Me.Count = 0
         Me.Description = Me.ListName
@@ -2851,7 +2851,7 @@ Imports VTVBA110
         'Might be based on Leaders or Laggards, but can't be both
         Me.BasedOn = "G"
 
-        Me.ListType = enuListType.enuTypeCustomGroup
+        Me.ListType = enuListType.enuCustomGroup
 
         Me.Count = 0
         Me.Description = Me.ListName
@@ -2882,7 +2882,7 @@ Imports VTVBA110
             tResolved = tRefSymbol
             If Not goDPMgr.ResolveSymbol(tToResolve.ToOTSymbol(), tRefSymbol.ToOTSymbol(), tNewSymbol) Then Return False
             tResolved.FromOTSymbol(tNewSymbol)
-            If bTranslate AndAlso (tResolved.nType = enuSymbolType.enuSymbolTypeIndex Or tResolved.nType = enuSymbolType.enuSymbolTypeMutualFund) Then
+            If bTranslate AndAlso (tResolved.nType = enuSymbolType.enuSymbolTypeIndex Or tResolved.nType = enuSymbolType.enuSymbolTypeFund) Then
                 tResolved.sSymbol = VendorSymbol(tResolved.sSymbol, tResolved.sSymbol, tResolved.sSymbol, tResolved.nType)
             End If
             Return True
@@ -2917,13 +2917,13 @@ Imports VTVBA110
                 End Select
             Case "$SECTOR"
                 tNewSymbol.sSymbol = tRefSymbol.sSector
-                tNewSymbol.nType = enuSymbolType.enuSymbolTypeDummy
+                tNewSymbol.nType = enuSymbolType.enuSymbolTypeGroup
             Case "$GROUP"
                 tNewSymbol.sSymbol = tRefSymbol.sGroup
-                tNewSymbol.nType = enuSymbolType.enuSymbolTypeDummy
+                tNewSymbol.nType = enuSymbolType.enuSymbolTypeGroup
             Case "$SUBGROUP"
                 tNewSymbol.sSymbol = tRefSymbol.sSubGroup
-                tNewSymbol.nType = enuSymbolType.enuSymbolTypeDummy
+                tNewSymbol.nType = enuSymbolType.enuSymbolTypeGroup
             Case Else
                 bResolved = False
         End Select

@@ -31,7 +31,7 @@ Partial Public Class CSymbolListManager
                 sSQL = oSourceList.SQLText & " AND NOT ([FocusList].[StaticLists] LIKE '*|" & oDestList.ListID & "|*')"
                 GetSymbolsDAO(goGlobals.gdbProfile, 1, sSQL, atSymbols, nNumSymbols)
                 For Each oSym As TypeSymbol In atSymbols
-                    oCustomGroup.AddSymbol(New CNSSymbol(oSym.sSymbol, oSym.sCountry, oSym.sExchange, enuSymbolType.Stock))
+                    oCustomGroup.AddSymbol(New CNSSymbol(oSym.sSymbol, oSym.sCountry, oSym.sExchange, enuSymbolType.enuSymbolTypeStock))
                 Next
             End If
 
@@ -151,7 +151,7 @@ Partial Public Class CSymbolListManager
     		
     		' retrieve contents of Symbols database, build giant array
     		
-    		If nType = enuSymbolType.Stock Then
+    		If nType = enuSymbolType.enuSymbolTypeStock Then
     			
     			sSQL = "SELECT Symbol, Country, Type, Exchange, MGSECT, MG_IG2, MG_IG3"
     			
@@ -181,7 +181,7 @@ Partial Public Class CSymbolListManager
     			
     			atSymbols(nNumSymbols).sName = ""
     			
-    			If nType = enuSymbolType.Stock Then
+    			If nType = enuSymbolType.enuSymbolTypeStock Then
     				
     				atSymbols(nNumSymbols).sSector = CStr(modDBUtils.ScreenForNull(oTempRecordSet.Fields("MGSECT").Value, ""))
     				' Non-empty sector, group and subgroup codes get an "MG" prefix. Empty ones
@@ -231,7 +231,7 @@ Partial Public Class CSymbolListManager
 				
 				For Each oList As CSymbolList In oFolder.Lists
 					If bMarkedAnalyzeOnly = False OrElse oList.IsAnalyzed = True Then
-						If bCustomOnly = False OrElse oList.ListType = enuListType.Custom Then
+						If bCustomOnly = False OrElse oList.ListType = enuListType.enuCustomList Then
 							lListCount = lListCount + 1
 						End If
 					End If
@@ -255,7 +255,7 @@ Partial Public Class CSymbolListManager
                 ' will not end at 100. Example: overall at 40 with 4 matching lists gives 15 per
                 ' list, ending at 100.
                 If Not ((bMarkedAnalyzeOnly = True AndAlso oList.IsAnalyzed = False) OrElse _
-                        (bCustomOnly = True AndAlso oList.ListType <> enuListType.Custom)) Then
+                        (bCustomOnly = True AndAlso oList.ListType <> enuListType.enuCustomList)) Then
 
                     SetStatusMessage(progressForm, TL("Calculating %1 list...", oList.ListName))
 
@@ -295,7 +295,7 @@ Partial Public Class CSymbolListManager
         Try
             Dim bCalced As Boolean
 			
-			dDBLastUpdated = goDBCD.LastUpdatedDate(GlobalCountry, enuSymbolType.Stock)
+			dDBLastUpdated = goDBCD.LastUpdatedDate(GlobalCountry, enuSymbolType.enuSymbolTypeStock)
 			
 			If bForce = False Then
 				' When not forced, a list whose LastCalculated compares at or after the database's
@@ -414,7 +414,7 @@ Partial Public Class CSymbolListManager
 
         Try
             ' New folders are always editable, deletable and viewable.
-            Return AddFolder(colFolders, FindNewFolderName(colFolders, ""), Convert.ToString(GetNewID(False, enuListType.Custom)), True, True, True)
+            Return AddFolder(colFolders, FindNewFolderName(colFolders, ""), Convert.ToString(GetNewID(False, enuListType.enuCustomList)), True, True, True)
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sLocalErrString)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sLocalErrString, False)
@@ -458,7 +458,7 @@ Partial Public Class CSymbolListManager
     		' The folder name is also written as its Description.
     		sSQL = String.Format("INSERT INTO {0} ([FolderID],[FolderName],[IsEditable],[IsViewable],[IsDeletable],[Description]) VALUES ({1},'{2}',{3},{4},{5},'{2}')", msSQLSymbolFolderTable, oFolder.FolderID, SQLFixup(oFolder.FolderName), oFolder.IsEditable, oFolder.IsViewable, oFolder.IsDeletable)
     		
-    		If UpdateDBWithListInfo(sSQL, enuListType.OmniScans) = True Then
+    		If UpdateDBWithListInfo(sSQL, enuListType.enuSystemList) = True Then
             Return True
         Else
             Return False
@@ -532,9 +532,9 @@ Partial Public Class CSymbolListManager
 
             oList = New CSymbolList(FindNewListName(sName, False), oFolder.FolderID)
 			
-			If nListType = enuListType.OmniVestAIQ Then
+			If nListType = enuListType.enuOmniVest Then
 				oList.ListId = sListId
-			ElseIf nListType = enuListType.MySymbols Then
+			ElseIf nListType = enuListType.enuStaticSymbolList Then
 				' MySymbols lists get decreasing negative IDs (for example -3 then -4), so they
 				' cannot collide with database IDs.
 				mnLastMySymbolsId = mnLastMySymbolsId - 1
@@ -547,7 +547,7 @@ Partial Public Class CSymbolListManager
 			
 			' MySymbols and OmniVestAIQ lists are kept only in memory. Other types join the folder
 			' only after their row is inserted.
-			If Not nListType = enuListType.OmniVestAIQ And Not nListType = enuListType.MySymbols AndAlso Not AddNewSymbolListToDB(oList) Then Return Nothing
+			If Not nListType = enuListType.enuOmniVest And Not nListType = enuListType.enuStaticSymbolList AndAlso Not AddNewSymbolListToDB(oList) Then Return Nothing
 			
             oFolder.Lists.AddList(oList)
 

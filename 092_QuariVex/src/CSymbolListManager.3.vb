@@ -13,11 +13,11 @@ Partial Public Class CSymbolListManager
         Select Case nListType
             ' Group and profile lists share the same default name. Any other type gets an empty
             ' name.
-            Case IOmniScansList.enuListType.group, IOmniScansList.enuListType.profile
+            Case IOmniScansList.enuListType.enuCustomList, IOmniScansList.enuListType.enuPairTrader
                 Return "New List"
-            Case IOmniScansList.enuListType.mySymbols
+            Case IOmniScansList.enuListType.enuStaticSymbolList
                 Return "My Global Symbols"
-            Case IOmniScansList.enuListType.customGroup
+            Case IOmniScansList.enuListType.enuCustomGroup
                 Return "My Group"
             Case Else
                 Return ""
@@ -210,7 +210,7 @@ Partial Public Class CSymbolListManager
                     oList.ListID = mnLastMySymbolsId.ToString
                     oList.FolderID = "0"
                     oList.FolderLookupID = "0"
-                    oList.SetDefaultProperties(IOmniScansList.enuListType.mySymbols)
+                    oList.SetDefaultProperties(IOmniScansList.enuListType.enuStaticSymbolList)
                     ' The list is only added when the folder doesn't already hold it, so a
                     ' repeated load does not add it twice.
                     If oStaticFolder.Lists.Contains(oList) = False Then
@@ -506,7 +506,7 @@ Partial Public Class CSymbolListManager
                 ' Only group-type lists inside negative-ID folders are deleted here.
                 If CInt(oFolder.FolderID) < 0 Then
                     For Each oList In oFolder.Lists
-                        If oList.ListType = IOmniScansList.enuListType.group Then
+                        If oList.ListType = IOmniScansList.enuListType.enuCustomList Then
                             DeleteList(oList)
                         End If
                     Next

@@ -206,7 +206,7 @@ DuplicateMySymbolsList_Exit:
             sSQLCriteria = String.Format("UPDATE [{0}] SET [FolderName]='{1}' WHERE [FolderID]={2}", msSQLSymbolFolderTable, SQLFixup(sNewName), oFolder.FolderID)
 
             ' Attempt to update list in the database
-            If Not UpdateDBWithListInfo(sSQLCriteria, IOmniScansList.enuListType.enuUnknown) Then GoTo RenameFolder_Exit
+            If Not UpdateDBWithListInfo(sSQLCriteria, IOmniScansList.enuListType.enuSystemList) Then GoTo RenameFolder_Exit
 
             ' Changing Name for Valid Input
             oFolder.FolderName = sNewName

@@ -800,7 +800,7 @@ Partial Public Class CSymbolListManager
         If Not DBSystemLists.FieldExists("Symbols", oList.ListShortName) Then
 
             '**Release DB...
-            ReleaseDatabase(GlobalCountry, enuSymbolType.enuListSymbol, False)
+            ReleaseDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock, False)
 
             Try
 
@@ -815,7 +815,7 @@ Partial Public Class CSymbolListManager
 
             Finally
 
-                AcquireDatabase(GlobalCountry, enuSymbolType.enuListSymbol, False)
+                AcquireDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock, False)
 
             End Try
 

@@ -18,7 +18,7 @@ Partial Public Class CSymbolListManager
             If DBSystemLists.FieldExists("Symbols", oList.ListShortName) = True Then
                 ' StaticList may not have entry in DB
 
-                ReleaseDatabase(GlobalCountry, enuSymbolType.SystemSymbol, False)
+                ReleaseDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock, False)
 
                 Try
 
@@ -32,9 +32,9 @@ Partial Public Class CSymbolListManager
                     ' The remaining database objects are released before compacting.
                     ReleaseDatabaseObjects()
 
-                    goDBCD.CompactDatabase(GlobalCountry, enuSymbolType.SystemSymbol)
+                    goDBCD.CompactDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock)
                 Finally
-                    AcquireDatabase(GlobalCountry, enuSymbolType.SystemSymbol, True)
+                    AcquireDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock, True)
                 End Try
 
                 goProcess.ProcessMajor = TL("Done.")
@@ -280,7 +280,7 @@ Partial Public Class CSymbolListManager
 
                     oThisList = New CSymbolList(oCust.DisplayName, oFolder.FolderID)
                     oThisList.ListID = oCust.Symbol
-                    oThisList.SetDefaultProperties(enuListType.cusListType)
+                    oThisList.SetDefaultProperties(enuListType.enuCustomList)
                     oThisList.Count = oCust.Count
                     oFolder.AddList(oThisList)
                 Next
@@ -480,9 +480,9 @@ Partial Public Class CSymbolListManager
 
         Select Case nListType
             ' blackListType is mapped only in GetCorrectDAODatabase. Here it returns Nothing.
-            Case enuListType.sysListType, enuListType.starListType, enuListType.symListType
+            Case enuListType.enuCustomList, enuListType.enuPairTrader, enuListType.enuSystemList
                 Return DBSystemLists
-            Case enuListType.proListType
+            Case enuListType.enuStaticSymbolList
                 Return Me.DBProfileLists
         End Select
         Return Nothing
@@ -491,9 +491,9 @@ Partial Public Class CSymbolListManager
     Private Function GetCorrectDAODatabase(ByVal nListType As enuListType) As DAO.Database
 
         Select Case nListType
-            Case enuListType.sysListType, enuListType.starListType, enuListType.symListType, enuListType.blackListType
+            Case enuListType.enuCustomList, enuListType.enuPairTrader, enuListType.enuSystemList, enuListType.enuCustomGroup
                 Return DAOSystemLists
-            Case enuListType.proListType
+            Case enuListType.enuStaticSymbolList
                 Return goGlobals.gdbProfile
         End Select
         Return Nothing
@@ -508,8 +508,8 @@ Partial Public Class CSymbolListManager
         ' A profile folder ID is drawn from the system database, so profile and system folders
         ' share one numbering.
         If bForList = False _
-            AndAlso nListType = enuListType.proListType Then
-            dDB = GetCorrectDAODatabase(enuListType.sysListType)
+            AndAlso nListType = enuListType.enuStaticSymbolList Then
+            dDB = GetCorrectDAODatabase(enuListType.enuCustomList)
         Else
             dDB = GetCorrectDAODatabase(nListType)
         End If
@@ -519,7 +519,7 @@ Partial Public Class CSymbolListManager
         ' from 1. Any other list type matches no case below, and 0 is returned.
         sSQL = String.Format("SELECT [MAX/MIN]([{0}]) AS [MinMaxId] FROM [{1}]", CStr(IIf(bForList = True, "ListID", "FolderID")), CStr(IIf(bForList, msSQLSymbolListTable, msSQLSymbolFolderTable)))
         Select Case nListType
-            Case enuListType.symListType, enuListType.blackListType
+            Case enuListType.enuSystemList, enuListType.enuCustomGroup
                 'Adding a system or status list; start new ListIDs at negative one and go down from there
                 sSQL = Replace(sSQL, "[MAX/MIN]", "MIN")
 
@@ -541,7 +541,7 @@ Partial Public Class CSymbolListManager
                 End If
 
                 Return -1
-            Case enuListType.proListType
+            Case enuListType.enuStaticSymbolList
                 sSQL = Replace(sSQL, "[MAX/MIN]", "MIN")
 
                 rsMaxMin = dDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset, dao.RecordsetOptionEnum.dbReadOnly)
@@ -555,7 +555,7 @@ Partial Public Class CSymbolListManager
 
                 Return MYSYMBOLS_LIST_ID_START
 
-            Case enuListType.sysListType, enuListType.starListType
+            Case enuListType.enuCustomList, enuListType.enuPairTrader
                 sSQL = Replace(sSQL, "[MAX/MIN]", "MAX")
 
                 rsMaxMin = dDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset, dao.RecordsetOptionEnum.dbReadOnly)
@@ -579,7 +579,7 @@ Partial Public Class CSymbolListManager
 
         ' Only symListType uses MIN. Every other type, profile included, gets MAX + 1 from the
         ' system database.
-        Dim sSQL As String = String.Format("SELECT {0}([{1}]) As NewID FROM [{2}]", Convert.ToString(IIf(nListType = enuListType.symListType, "MIN", "MAX")), Convert.ToString(IIf(bForList, "ListID", "FolderID")), Convert.ToString(IIf(bForList, msSQLSymbolListTable, msSQLSymbolFolderTable)))
+        Dim sSQL As String = String.Format("SELECT {0}([{1}]) As NewID FROM [{2}]", Convert.ToString(IIf(nListType = enuListType.enuSystemList, "MIN", "MAX")), Convert.ToString(IIf(bForList, "ListID", "FolderID")), Convert.ToString(IIf(bForList, msSQLSymbolListTable, msSQLSymbolFolderTable)))
         Dim dDB As DAO.Database = DAOSystemLists
         Dim rsMaxMin As DAO.Recordset
 
@@ -592,7 +592,7 @@ Partial Public Class CSymbolListManager
         Loop
 
         rsMaxMin.Close()
-        If nListType = enuListType.symListType Then
+        If nListType = enuListType.enuSystemList Then
             'Adding a system or status list; start new ListIDs at negative one and go down from there
             If IsDBNull(vTemp) OrElse CInt(vTemp) > -1 Then
                 nNewID = -1

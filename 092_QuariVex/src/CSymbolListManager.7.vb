@@ -226,7 +226,7 @@ Partial Public Class CSymbolListManager
 
 		oStartList.ListID = sStartListID
 		
-		oStartList.SetDefaultProperties(ZenveLor.IOmniScansList.enuListType.ltGroup)
+		oStartList.SetDefaultProperties(ZenveLor.IOmniScansList.enuListType.enuSystemList)
 		
 		oStartList.IsAlwaysAnalyzed = True
 		oStartList.IsDeletable = False
@@ -584,7 +584,7 @@ Partial Public Class CSymbolListManager
 		Try
 			' The symbol database is released before altering the table and is reacquired in the
 			' outer Finally, even when a drop or add fails.
-			Call ReleaseDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbol, False)
+			Call ReleaseDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbolTypeStock, False)
 			Try
 				For Each oFieldName In colDelFields
 					sSQL = "ALTER TABLE [Symbols] DROP " & modDBUtils.SQLFixup(oFieldName)
@@ -596,7 +596,7 @@ Partial Public Class CSymbolListManager
 				' the database is compacted.
 				Call ReleaseDatabaseObjects()
 				Try
-					goDBCD.CompactDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbol)
+					goDBCD.CompactDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbolTypeStock)
 				Finally
 					Call OpenDatabaseObjects()
 				End Try
@@ -605,7 +605,7 @@ Partial Public Class CSymbolListManager
 				Next
 
 			Finally
-				AcquireDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbol, False)
+				AcquireDatabase(GlobalCountry(), ZenveLor.enuSymbolType.enuSymbolTypeStock, False)
 			End Try
 
 		Catch ex As OleDb.OleDbException

@@ -319,7 +319,7 @@ Partial Public Class CSymbolListManager
                     oCriteriaRule.Description = GetXMLValue(oXmlElement, "@desc")
                     oCriteriaRule.Symbol = GetXMLValue(oXmlElement, "@symbol")
                     ' Fundamental rules always use a one-day period with compression 1.
-                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
 
                 Case enuCriteriaRuleType.enuTechnicalFormula
                     oCriteriaRule = New CCriteriaRule("")
@@ -339,7 +339,7 @@ Partial Public Class CSymbolListManager
                         oCriteriaRule.Timeframe = New CPeriod(Integer.Parse(sAttributeValue), _
                                                               Short.Parse(GetXMLValue(oXmlElement, "@compression")))
                     Else
-                        oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                        oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     End If
 
                     sAttributeValue = GetXMLValue(oXmlElement, "@currentSessionOnly")
@@ -357,7 +357,7 @@ Partial Public Class CSymbolListManager
                     If sAttributeValue <> String.Empty Then
                         oCriteriaRule.TradingSession = Integer.Parse(sAttributeValue)
                     Else
-                        oCriteriaRule.TradingSession = enuTradingSession.Day
+                        oCriteriaRule.TradingSession = enuTradingSession.enuRTH
                     End If
 
                     oCriteriaRule.SymbolCount = IIf(IsNumeric(GetXMLValue(oXmlElement, "@count")), GetXMLValue(oXmlElement, "@count"), 0)
@@ -382,7 +382,7 @@ Partial Public Class CSymbolListManager
                     oCriteriaRule.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalRangeBoth
                     oCriteriaRule.Description = GetXMLValue(oXmlElement, "@desc")
                     oCriteriaRule.Symbol = GetXMLValue(oXmlElement, "@symbol")
-                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     oCriteriaRule.SymbolCount = IIf(IsNumeric(GetXMLValue(oXmlElement, "@count")),
                                                     GetXMLValue(oXmlElement, "@count"), 0)
 
@@ -403,7 +403,7 @@ Partial Public Class CSymbolListManager
                     oCriteriaRule.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalRangeLowerOnly
                     oCriteriaRule.Description = GetXMLValue(oXmlElement, "@desc")
                     oCriteriaRule.Symbol = GetXMLValue(oXmlElement, "@symbol")
-                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     oCriteriaRule.SymbolCount = IIf(IsNumeric(GetXMLValue(oXmlElement, "@count")),
                                                     GetXMLValue(oXmlElement, "@count"), 0)
 
@@ -418,7 +418,7 @@ Partial Public Class CSymbolListManager
                     oCriteriaRule.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalField
                     oCriteriaRule.Description = GetXMLValue(oXmlElement, "@desc")
                     oCriteriaRule.Symbol = GetXMLValue(oXmlElement, "@symbol")
-                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
 
                 Case enuCriteriaRuleType.enuFundamentalRangeUpperOnly
 
@@ -434,10 +434,10 @@ Partial Public Class CSymbolListManager
                     oCriteriaRule.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalRangeUpperOnly
                     oCriteriaRule.Description = GetXMLValue(oXmlElement, "@desc")
                     oCriteriaRule.Symbol = GetXMLValue(oXmlElement, "@symbol")
-                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.OneDay, 1)
+                    oCriteriaRule.Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     oCriteriaRule.SymbolCount = IIf(IsNumeric(GetXMLValue(oXmlElement, "@count")), GetXMLValue(oXmlElement, "@count"), 0)
 
-                Case enuCriteriaRuleType.enuNone
+                Case enuCriteriaRuleType.enuBlank
                     'Do nothing
 
             End Select

@@ -57,7 +57,7 @@ Partial Public Class CSymbolListManager
                         oList.FolderID = oFolder.FolderID
                         ' The imported list always gets a fresh ID, because CreateListFromXML is
                         ' called with bForRestore False and so never reads the file's listID.
-                        oList.ListID = Convert.ToString(GetNewID(True, enuListType.USERDEFINED))
+                        oList.ListID = Convert.ToString(GetNewID(True, enuListType.enuCustomList))
                         oList.ParentListID = oList.ListID
                         ' The filter is rebuilt from the short name rather than taken from the
                         ' file. For example, a short name of ABC gives "[ABC] <> 0".
@@ -142,7 +142,7 @@ Partial Public Class CSymbolListManager
 
                 If oList IsNot Nothing Then
                     oList.FolderID = oFolder.FolderID
-                    oList.ListID = Convert.ToString(GetNewID(True, enuListType.USERDEFINED))
+                    oList.ListID = Convert.ToString(GetNewID(True, enuListType.enuCustomList))
                     oList.ParentListID = oList.ListID
                     oList.SQLText = String.Format("[{0}] <> 0", oList.ListShortName)
                     oList.IsAnalyzed = bSelectInProfile
@@ -267,7 +267,7 @@ Partial Public Class CSymbolListManager
             If oFolder IsNot Nothing Then
                 ' Folders always get a new ID, even on restore, while lists keep the listID from
                 ' the file on restore.
-                oFolder.FolderID = Convert.ToString(GetNewID_DAO(False, enuListType.USERDEFINED))
+                oFolder.FolderID = Convert.ToString(GetNewID_DAO(False, enuListType.enuCustomList))
                 If AddFolderToDB(oFolder) Then 'Add the folder to the DB
                     Folders.Insert(lIndex, oFolder)
                     lIndex += 1
@@ -282,7 +282,7 @@ Partial Public Class CSymbolListManager
                             oList.FolderID = oFolder.FolderID
                             ' A new ID is assigned only when the file supplied none. Restored
                             ' lists otherwise keep their original IDs.
-                            If oList.ListID.Length <= 0 Then oList.ListID = Convert.ToString(GetNewID(True, enuListType.USERDEFINED))
+                            If oList.ListID.Length <= 0 Then oList.ListID = Convert.ToString(GetNewID(True, enuListType.enuCustomList))
                             oList.ParentListID = oList.ListID
 
                             oList.LastCalculated = Nothing
@@ -334,7 +334,7 @@ Partial Public Class CSymbolListManager
         ' The file's listID is kept only for a restore. An import leaves ListID to be assigned by
         ' the caller.
         If bForRestore Then oList.ListID = GetXMLValue(xmlSymbolListNode, "@listID")
-        oList.ListType = enuListType.USERDEFINED
+        oList.ListType = enuListType.enuCustomList
         oList.Description = oList.ListName
         oList.Count = 0
         oList.BasedOn = GetXMLValue(xmlSymbolListNode, "@basedOn")

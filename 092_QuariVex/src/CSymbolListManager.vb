@@ -279,7 +279,7 @@ Partial Public Class CSymbolListManager
          ' The path must be set before OpenDatabaseObjects. DBSystemLists builds its connection
          ' string from it only when it first creates the connection, so a later path change has no
          ' effect until ReleaseDatabaseObjects clears the connection.
-         msSystemDatabase = CFileDatabase.GetSymbolsDatabaseName(gsRootPath, modDataGlobal.GlobalCountry, ZenveLor.enuSymbolType.enuXFund, CFileDatabase.enuDatabaseType.enuWorking)
+         msSystemDatabase = CFileDatabase.GetSymbolsDatabaseName(gsRootPath, modDataGlobal.GlobalCountry, ZenveLor.enuSymbolType.enuSymbolTypeStock, CFileDatabase.enuDatabaseType.enuWorking)
 
          OpenDatabaseObjects()
 
@@ -545,7 +545,7 @@ Partial Public Class CSymbolListManager
       oMySymbolsList = New CSymbolList(MYSYMBOLS_LIST_NAME, MYSYMBOLS_PROFILE_FOLDER_ID)
       With oMySymbolsList
          .ListID = MYSYMBOLS_LIST_ID
-         .SetDefaultProperties(enuListType.enuSymbolList)
+         .SetDefaultProperties(enuListType.enuStaticSymbolList)
          .IsAlwaysAnalyzed = True
          .IsDeletable = False
          .IsEditable = False
@@ -593,7 +593,7 @@ Partial Public Class CSymbolListManager
             ' FolderLookupID follows the list's own ID, as the profile My Symbols list does with
             ' MYSYMBOLS_LIST_ID.
             .FolderLookupID = .ListID
-            .SetDefaultProperties(enuListType.enuSymbolList)
+            .SetDefaultProperties(enuListType.enuStaticSymbolList)
             .IsDeletable = True
             .IsAlwaysAnalyzed = False
             ' The file name comes from SymbolToFile, so the count belongs to the file for this

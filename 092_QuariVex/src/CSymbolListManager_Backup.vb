@@ -108,7 +108,7 @@ Partial Public Class CSymbolListManager
                         AddRemoveFields(colFieldsToAdd, colFieldsToRemove)
                     Else
                         'Compact the main database
-                        CompactDatabase(GlobalCountry(), enuSymbolType.Stock)
+                        CompactDatabase(GlobalCountry(), enuSymbolType.enuSymbolTypeStock)
                     End If
                     ' Progress adds 10 for the cleanup and 5 each for backup, delete and reload,
                     ' so it reaches 25 (or 15 without cleanup) before any recalculation.
@@ -397,7 +397,7 @@ InvalidExit:
     ''' backup file is then split into Auto and Manual copies and removed.
     ''' </summary>
     Private Sub ConvertListsBackupV1ToV2()
-        CopyDirectory(GetOmniScanApplicationDataPathV1(), False, GetOmniScanApplicationDataPath(), False, True, enuOverwriteMode.Always)
+        CopyDirectory(GetOmniScanApplicationDataPathV1(), False, GetOmniScanApplicationDataPath(), False, True, enuOverwriteMode.enuAlwaysOverwrite)
         System.IO.Directory.Delete(GetOmniScanApplicationDataPathV1(), True)
 
         Dim sOSLBackupFilePath, sOSLBackupFilePathAuto, sOSLBackupFilePathManual As String

@@ -60,7 +60,7 @@ Public Class CTechnicalScans
             If goDPMgr Is Nothing Then Exit Sub
 
             'Create our dp (does not need to load the cache file)
-            moDP = goDPMgr.CreateDP("DELL", "US", "NASDAQ", ZenveLor.enuSymbolType.enuStock, New VelnoMex.CPeriod(ZenveLor.enuPeriodicity.enuDaily, 1))
+            moDP = goDPMgr.CreateDP("DELL", "US", "NASDAQ", ZenveLor.enuSymbolType.enuSymbolTypeStock, New VelnoMex.CPeriod(ZenveLor.enuPeriodicity.enuPeriodDaily, 1))
             ' Set only after moDP exists, because LoadDPData writes into moDP without checking
             ' it.
             mbInitialized = True
@@ -212,7 +212,7 @@ Public Class CTechnicalScans
             If Not mbInitialized Then Initialize(False)
             If goIDE Is Nothing Then Exit Sub
 
-            goIDE.Compile(ZenveLor.enuVBACompileProject.enuOmniScan, sListName, False, False, True, False, Nothing, sCompileErrors)
+            goIDE.Compile(ZenveLor.enuVBACompileProject.enuCompileLists, sListName, False, False, True, False, Nothing, sCompileErrors)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & StrDup(2, vbNewLine) & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)

@@ -338,29 +338,5 @@ Partial Public Class ctlOmniScans
 		End Try
 
 	End Sub
-	Friend WithEvents pnlSortValue As System.Windows.Forms.Panel
-	Friend WithEvents grpSortValue As System.Windows.Forms.GroupBox
-	Friend WithEvents Label3 As System.Windows.Forms.Label
-	Friend WithEvents lblEditorSize As System.Windows.Forms.Label
-	Friend WithEvents numTopMembers As System.Windows.Forms.NumericUpDown
-	Friend WithEvents cmbSortOrder As System.Windows.Forms.ComboBox
-	Friend WithEvents Label5 As System.Windows.Forms.Label
-	Friend WithEvents Label2 As System.Windows.Forms.Label
-	Friend WithEvents cmdSortFundamental As System.Windows.Forms.Button
-	Friend WithEvents cmdApplySort As System.Windows.Forms.Button
-	Friend WithEvents cmdSortTechnical As System.Windows.Forms.Button
-	Friend WithEvents Label4 As System.Windows.Forms.Label
-	Friend WithEvents cmdClear As System.Windows.Forms.Button
-	Friend WithEvents cmdReset As System.Windows.Forms.Button
-	Friend WithEvents pnlUpdateFrequency As System.Windows.Forms.Panel
-	Friend WithEvents fraUpdateInterval As System.Windows.Forms.GroupBox
-	Friend WithEvents optDontUpdateAutomatically As System.Windows.Forms.RadioButton
-	Friend WithEvents optAutomaticListUpdate As System.Windows.Forms.RadioButton
-	Friend WithEvents btnApplyUpdateFrequency As System.Windows.Forms.Button
-	Friend WithEvents lblUpdateMinute As System.Windows.Forms.Label
-	Friend WithEvents upDownUpdateIntervalMinutes As System.Windows.Forms.NumericUpDown
-	Friend WithEvents Label1 As System.Windows.Forms.Label
-	Friend WithEvents upDownUpdateIntervalSeconds1 As System.Windows.Forms.NumericUpDown
-	Friend WithEvents cmdEditRule As System.Windows.Forms.Button
 End Class
 #End If

@@ -40,9 +40,9 @@ Public Structure TypeOmniField
         Get
             Dim sEx As String = String.Empty
             Try
-                Return ((Me.nType = ZenveLor.enuFieldType.dtNumber OrElse _
-                         Me.nType = ZenveLor.enuFieldType.dtCurrency OrElse _
-                         Me.nType = ZenveLor.enuFieldType.dtPercentage))
+                Return ((Me.nType = ZenveLor.enuFieldType.enuFieldTypeDouble OrElse _
+                         Me.nType = ZenveLor.enuFieldType.enuFieldTypeSingle OrElse _
+                         Me.nType = ZenveLor.enuFieldType.enuFieldTypeLong))
             Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sEx)
                 ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEx, False)
             End Try

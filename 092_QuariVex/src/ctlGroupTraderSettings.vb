@@ -36,11 +36,11 @@ Public Class ctlGroupTraderSettings
             chkAnalyzeTopMembers.Checked = Not tSettings.bAnalyzeAll
             chkNewSignals.Checked = tSettings.bUseNewAndReinforced
             Select Case tSettings.nVotingMethod
-                Case ZenveLor.enuGroupVotingMethod.MAJORITY
+                Case ZenveLor.enuGroupVotingMethod.enuMajority
                     optMajority.Checked = True
-                Case ZenveLor.enuGroupVotingMethod.ALL
+                Case ZenveLor.enuGroupVotingMethod.enuAll
                     optAll.Checked = True
-                Case ZenveLor.enuGroupVotingMethod.PERCENT
+                Case ZenveLor.enuGroupVotingMethod.enuPercentage
                     optPercent.Checked = True
                 ' An unknown stored method is shown as Majority, so saving writes MAJORITY back.
                 Case Else
@@ -104,13 +104,13 @@ Public Class ctlGroupTraderSettings
             tSettings.bUseNewAndReinforced = chkNewSignals.Checked
             ' With no option checked, Majority is saved, matching the fallback in Initialize.
             If optMajority.Checked Then
-                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.MAJORITY
+                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.enuMajority
             ElseIf optAll.Checked Then
-                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.ALL
+                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.enuAll
             ElseIf optPercent.Checked Then
-                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.PERCENT
+                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.enuPercentage
             Else
-                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.MAJORITY
+                tSettings.nVotingMethod = ZenveLor.enuGroupVotingMethod.enuMajority
             End If
             tSettings.bWeightedVoting = chkWeightedVoting.Checked
             tSettings.bPlotGroupChart = chkPlotGroupChart.Checked

@@ -124,8 +124,8 @@ Public Class ctlNSSymbolLookup
     ReDim malviIndexListViewItems(-1)
     ReDim malviStockListViewItems(-1)
 
-    LoadSymbolArray(enuSymbolType.gnSTOCK_INDEX_TYPE, malviIndexListViewItems, mslIndexArrayList)
-    LoadSymbolArray(enuSymbolType.gnSTOCK_TYPE, malviStockListViewItems, mslStockArrayList)
+    LoadSymbolArray(enuSymbolType.enuSymbolTypeIndex, malviIndexListViewItems, mslIndexArrayList)
+    LoadSymbolArray(enuSymbolType.enuSymbolTypeStock, malviStockListViewItems, mslStockArrayList)
 
     ' This must come after both arrays are loaded. Changing the selection raises
     ' SelectedIndexChanged, which fills the list view from those arrays.

@@ -484,7 +484,7 @@ Partial Public Class ctlOmniScans
         ' disabled.
         Dim bSortEnabled As Boolean = SelectedList IsNot Nothing _
                                       AndAlso Not SelectedList.IsStatic _
-                                      AndAlso SelectedList.ListType <> IOmniScansList.enuListType.enuReportList
+                                      AndAlso SelectedList.ListType <> IOmniScansList.enuListType.enuOmniVest
 
         grpSortValue.Enabled = bSortEnabled
         pnlSortValue.Enabled = bSortEnabled

@@ -22,24 +22,9 @@ Partial Public Class ctlOmniScans
     Inherits ZenveLor.ctlVB6UserControlBase
 
     #Region "Generated Code"
-        Friend WithEvents lvCriteriaRules As System.Windows.Forms.ListView
-        Friend WithEvents mnuAddCriteriaRule As System.Windows.Forms.MenuItem
-        Friend WithEvents mnuAddFundamentalRangeRule As System.Windows.Forms.MenuItem
-        Friend WithEvents mnuAddTechFormulaRule As System.Windows.Forms.MenuItem
     #End Region
 
     #Region "Class Members"
-    ''' <summary>
-    ''' Held WithEvents so its button events reach the handlers below. Those handlers act on the
-    ''' rule selected in lvCriteriaRules.
-    ''' </summary>
-    Private WithEvents mfrmTechFormulaEditor As VTVBA110.frmFormulaBuilder
-    Private WithEvents mfrmFundamentalEditor As frmFundamentalRuleEditor
-    ''' <summary>
-    ''' Created again for each save to the library and cleared after use.
-    ''' </summary>
-    Private WithEvents mfrmSaveAsDlg As VTVBA110.frmSaveAs
-    Private WithEvents moCriteriaLibrary As CCriteriaRuleLibrary
 
     #End Region
 

@@ -352,7 +352,7 @@ Partial Public Class ctlOmniScans
 			End If
 			' IsProcessing blocks a second add from starting while one is still running.
 			If IsProcessing = False Then
-				OnAddNewList(oFolder, IOmniScansList.enuListType.enuListTypePairTradeList)
+				OnAddNewList(oFolder, IOmniScansList.enuListType.enuPairTrader)
 			End If
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
@@ -372,7 +372,7 @@ Partial Public Class ctlOmniScans
 				NSMsgBox("Unable to find or create folder to add List to.", MsgBoxStyle.Information, "OmniScan")
 			End If
 			If IsProcessing = False Then
-				OnAddNewList(oFolder, IOmniScansList.enuListType.enuListTypeScanList)
+				OnAddNewList(oFolder, IOmniScansList.enuListType.enuCustomList)
 			End If
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
@@ -389,7 +389,7 @@ Partial Public Class ctlOmniScans
 				NSMsgBox("Unable to find or create ""My Symbols"" folder to add List to.", MsgBoxStyle.Information, "OmniScan")
 			End If
 			If IsProcessing = False Then
-				OnAddNewList(oFolder, IOmniScansList.enuListType.enuListTypeStaticList)
+				OnAddNewList(oFolder, IOmniScansList.enuListType.enuStaticSymbolList)
 			End If
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
@@ -406,7 +406,7 @@ Partial Public Class ctlOmniScans
 				NSMsgBox("Unable to find or create ""My Symbols"" folder to add List to.", MsgBoxStyle.Information, "OmniScan")
 			End If
 			If IsProcessing = False Then
-				OnAddNewList(oFolder, IOmniScansList.enuListType.enuListTypeCustomGroup)
+				OnAddNewList(oFolder, IOmniScansList.enuListType.enuCustomGroup)
 			End If
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
@@ -433,7 +433,7 @@ Partial Public Class ctlOmniScans
 
 				' The group is created first because its symbol is needed to add the list. If it
 				' cannot be created, no list is added.
-				If (nListType = IOmniScansList.enuListType.enuListTypeCustomGroup) Then
+				If (nListType = IOmniScansList.enuListType.enuCustomGroup) Then
 					oGroup = goGroupsManager.CreateGroup()
 					If (oGroup Is Nothing) Then
 						IsProcessing = False
@@ -450,9 +450,9 @@ Partial Public Class ctlOmniScans
 
 					mbUserListsChanged = mbUserListsChanged Or oList.IsUserList
 
-					If (nListType = IOmniScansList.enuListType.enuListTypeCustomGroup) Then
+					If (nListType = IOmniScansList.enuListType.enuCustomGroup) Then
 						oList.ListName = oGroup.DisplayName
-					End If	'If (nListType = enuListType.enuListTypeCustomGroup) Then
+					End If	'If (nListType = enuListType.enuCustomGroup) Then
 
 					' Select Case True takes the first true case, so an always-analyzed list is
 					' locked even if it is also analyzed.
@@ -478,7 +478,7 @@ Partial Public Class ctlOmniScans
 
 					'K4RI-1119   changed TrueFalse to bolean 'var'.
 					' don not rename custom group list; automathicaly uses gfxgrouping name.
-					If Not (nListType = IOmniScansList.enuListType.enuListTypeCustomGroup) Then
+					If Not (nListType = IOmniScansList.enuListType.enuCustomGroup) Then
 						' Custom group lists keep the group's display name. Every other new list
 						' goes straight into rename.
 						Call OnRenameList(Nothing, Nothing)		'K4RI-1119   put in condition to trap custom group lists for renaming.
@@ -526,9 +526,9 @@ Partial Public Class ctlOmniScans
 
 		' The destination folder is chosen by the source list type.
 		Select Case Me.SelectedList.ListType
-			Case IOmniScansList.enuListType.enuListTypeCustomGroup
+			Case IOmniScansList.enuListType.enuCustomGroup
 				oFolderTreeNode = FindGroupsFolderNode()
-			Case IOmniScansList.enuListType.enuListTypeStaticList
+			Case IOmniScansList.enuListType.enuStaticSymbolList
 				oFolderTreeNode = FindStaticFolderNode()
 			Case Else
 				oFolderTreeNode = FindFirstEditableFolderNode(True)
@@ -558,12 +558,12 @@ Partial Public Class ctlOmniScans
 			If (Me.SelectedList.IsCustomGroup) Then
 				' oNewGroup is set here, because a custom group that could not be duplicated has
 				' already returned.
-				oList = goSymbolListManager.AddSymbolList(oFolder, IOmniScansList.enuListType.enuListTypeCustomGroup, oNewGroup.Symbol)
+				oList = goSymbolListManager.AddSymbolList(oFolder, IOmniScansList.enuListType.enuCustomGroup, oNewGroup.Symbol)
 				oList.ListName = oNewGroup.DisplayName
 			Else
 				' The new list type follows the destination folder: pair trade in a pair-trader
 				' folder, otherwise scan.
-				oList = goSymbolListManager.CloneList(Me.SelectedList, CType(IIf(oFolder.IsPairTraderFolder = True, IOmniScansList.enuListType.enuListTypePairTradeList, IOmniScansList.enuListType.enuListTypeScanList), IOmniScansList.enuListType), oFolder)
+				oList = goSymbolListManager.CloneList(Me.SelectedList, CType(IIf(oFolder.IsPairTraderFolder = True, IOmniScansList.enuListType.enuPairTrader, IOmniScansList.enuListType.enuCustomList), IOmniScansList.enuListType), oFolder)
 			End If
 
 			If oList IsNot Nothing Then
@@ -578,7 +578,7 @@ Partial Public Class ctlOmniScans
 				Me.ctlNSTreeview.RefreshSymbolCount(True)
 				IsProcessing = False
 
-				If Not (oList.ListType = IOmniScansList.enuListType.enuListTypeCustomGroup) Then
+				If Not (oList.ListType = IOmniScansList.enuListType.enuCustomGroup) Then
 					Call OnRenameList(Nothing, Nothing)
 				End If
 			End If

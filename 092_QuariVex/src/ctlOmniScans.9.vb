@@ -52,7 +52,7 @@ Partial Public Class ctlOmniScans
                 ' A list with no sort criteria falls back to Daily, compression 1, full session,
                 ' regular trading session.
                 If oList.SortCriteria Is Nothing Then
-                    mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, New CPeriod(enuPeriodicity.Daily, 1), False, enuTradingSession.Regular, Editor.Enums.UserType.Institutional)
+                    mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False, enuTradingSession.enuRTH, Editor.Enums.UserType.Institutional)
                 Else
                     mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, CType(oList.SortCriteria.Timeframe, CPeriod), oList.SortCriteria.UseCurrentSessionOnly, oList.SortCriteria.TradingSession, Editor.Enums.UserType.Institutional)
                 End If
@@ -74,7 +74,7 @@ Partial Public Class ctlOmniScans
                     ' own timeframe object.
                     .Timeframe = New CPeriod(oList.SortCriteria.Timeframe.Periodicity, oList.SortCriteria.Timeframe.Compression)
                 Else
-                    .Timeframe = New CPeriod(enuPeriodicity.Daily, 1)
+                    .Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     .FormulaText = ""
                     .Description = ""
                     .Symbol = ""

@@ -304,7 +304,7 @@ Partial Public Class ctlOmniScansV2
             Else
                 ' A Nothing folder is passed on as is. OnAddNewList does nothing for it apart from
                 ' resetting IsProcessing.
-                Call OnAddNewList(oFolderTreeNode, enuListType.enuScripted)
+                Call OnAddNewList(oFolderTreeNode, enuListType.enuCustomList)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, True)
@@ -325,7 +325,7 @@ Partial Public Class ctlOmniScansV2
             If IsProcessing Then
                 Exit Sub
             Else
-                Call OnAddNewList(oFolderTreeNode, enuListType.enuStatic)
+                Call OnAddNewList(oFolderTreeNode, enuListType.enuStaticSymbolList)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, True)
@@ -375,7 +375,7 @@ Partial Public Class ctlOmniScansV2
                 RaiseEvent BeforeAddList()
 
                 ' Get the new name from the dialog
-                If nListType = enuListType.enuCustomGroup Or nListType = enuListType.enuStatic Then
+                If nListType = enuListType.enuCustomGroup Or nListType = enuListType.enuStaticSymbolList Then
                     If nListType = enuListType.enuCustomGroup Then
                         ' The group is created before the list because its Symbol becomes the list
                         ' name. If creation fails, nothing is added.
@@ -481,7 +481,7 @@ Partial Public Class ctlOmniScansV2
     End Sub
 
     'Purpose: Create a temp node (in memory only), put into edit mode, etc.
-    Public Sub CloneList(ByVal bAsTechnical As Boolean) Implements _ctlOmniScansV2.CloneList
+    Public Sub CloneList(ByVal bAsTechnical As Boolean)
         Dim sNativeError As String = String.Empty
         Try
 
@@ -508,7 +508,7 @@ Partial Public Class ctlOmniScansV2
                 Select Case SelectedList.ListType
                     Case enuListType.enuCustomGroup
                         oFolderTreeNode = FindGroupsFolderNode()
-                    Case enuListType.enuStatic
+                    Case enuListType.enuStaticSymbolList
                         oFolderTreeNode = FindStaticFolderNode()
                     Case Else
                         oFolderTreeNode = FindFirstEditableFolderNode(True)
@@ -571,7 +571,7 @@ Partial Public Class ctlOmniScansV2
                     oTempList.IsAnalyzed = True
                 Else
                     'Is the cloned list.
-                    oTempList = goSymbolListManager.CloneList(SelectedList, enuListType.enuScripted, oListFolder)
+                    oTempList = goSymbolListManager.CloneList(SelectedList, enuListType.enuCustomList, oListFolder)
                 End If
 
                 If oTempList IsNot Nothing Then
@@ -609,7 +609,7 @@ Partial Public Class ctlOmniScansV2
 
                     ' Only a new, non-replaced scripted duplicate is put into rename mode; group
                     ' and static copies keep their generated names.
-                    If bReplacedStaticList = False AndAlso Not (oTempList.ListType = enuListType.enuCustomGroup Or oTempList.ListType = enuListType.enuStatic) Then
+                    If bReplacedStaticList = False AndAlso Not (oTempList.ListType = enuListType.enuCustomGroup Or oTempList.ListType = enuListType.enuStaticSymbolList) Then
                         'Initiate the edit of the new list name.
                         OnRenameList(Nothing, Nothing)
                     End If
@@ -696,7 +696,7 @@ Partial Public Class ctlOmniScansV2
             Try
                 ' The only difference from cmdScanAll_Click_1 is the last argument: True here,
                 ' False there.
-                oScan.UpdateLists(ZenveLor.enuSymbolType.enuScripted, True, False, True)
+                oScan.UpdateLists(ZenveLor.enuSymbolType.enuSymbolTypeStock, True, False, True)
             Finally
                 gnAppWindow = nPrevWindow
             End Try
@@ -715,7 +715,7 @@ Partial Public Class ctlOmniScansV2
 
             gnAppWindow = Me.ParentForm.Handle
             Try
-                oScan.UpdateLists(ZenveLor.enuSymbolType.enuScripted, True, False, False)
+                oScan.UpdateLists(ZenveLor.enuSymbolType.enuSymbolTypeStock, True, False, False)
             Finally
                 gnAppWindow = nPrevWindow
             End Try

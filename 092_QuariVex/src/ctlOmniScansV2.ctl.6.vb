@@ -755,14 +755,14 @@ Partial Public Class ctlOmniScansV2
                         .Timeframe = New CPeriod(oMethod.SortCriteria.Timeframe.Periodicity, oMethod.SortCriteria.Timeframe.Compression)
                     Else
                         ' Timeframe, FormulaText, Description, Symbol
-                        .Timeframe = New CPeriod(enuPeriodicity.DailyBar, 1)
+                        .Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                         .FormulaText = ""
                         .Description = ""
                         .Symbol = ""
                     End If
                 Else
                     ' Timeframe, FormulaText, Description, Symbol
-                    .Timeframe = New CPeriod(enuPeriodicity.DailyBar, 1)
+                    .Timeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     .FormulaText = ""
                     .Description = ""
                     .Symbol = ""

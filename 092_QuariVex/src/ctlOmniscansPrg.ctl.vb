@@ -140,7 +140,7 @@ Dim sStack As String = String.Empty
         If .IsStatic Then
             Exit Sub
         End If
-        If .ListType = IOmniScansList.enuListType.eltSORTED_SCAN Then
+        If .ListType = IOmniScansList.enuListType.enuOmniVest Then
             Exit Sub
         End If
 

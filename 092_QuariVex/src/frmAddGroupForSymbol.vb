@@ -238,7 +238,7 @@ Public Class frmAddGroupForSymbol
                     atSymbols(nNumSymbols).sCountry = oResult.Country
                     atSymbols(nNumSymbols).sExchange = oResult.Exchange
 
-                    atSymbols(nNumSymbols).nSymbolType = enuSymbolType.TELDAREL
+                    atSymbols(nNumSymbols).nSymbolType = enuSymbolType.enuSymbolTypeStock
                     nNumSymbols += 1
                 Next
 
@@ -265,7 +265,7 @@ Public Class frmAddGroupForSymbol
             ' Parallel to anTimeframes, so both arrays must keep the same length. The pairs are 1
             ' day, then 1, 5, 15, 30 and 60 minutes. They are used only when the service supplies
             ' no timeframes.
-            Dim anCompression() As ZenveLor.enuPeriodicity = New ZenveLor.enuPeriodicity() {enuPeriodicity.eptDay, enuPeriodicity.eptMinute, enuPeriodicity.eptMinute, enuPeriodicity.eptMinute, enuPeriodicity.eptMinute, enuPeriodicity.eptMinute}
+            Dim anCompression() As ZenveLor.enuPeriodicity = New ZenveLor.enuPeriodicity() {enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodMinutes}
 
             anTimeframes = New Short() {1, 1, 5, 15, 30, 60}
 

@@ -118,7 +118,7 @@ Public Class frmOmniScan
                 mtreeCurrentList.Nodes.Clear()
                 ' Reads the same US stock timestamp that cmdUpdateSubscriptions_Click refreshes
                 ' after a download.
-                lblListsLastUpdated.Text = "Last Updated: " + goDBCD.SubscriptionsLastUpdatedLocalTime("US", enuSymbolType.Stock).ToString
+                lblListsLastUpdated.Text = "Last Updated: " + goDBCD.SubscriptionsLastUpdatedLocalTime("US", enuSymbolType.enuSymbolTypeStock).ToString
 
                 ' Refreshes the My Symbols list before the control is initialized, so its count is
                 ' current when shown.
@@ -777,7 +777,7 @@ Public Class frmOmniScan
         sERROR_LOC = String.Empty
 
         Try
-            Dim anDownloadSymbolTypes() As enuSymbolType = New enuSymbolType() {enuSymbolType.Stock} 'just download stock data
+            Dim anDownloadSymbolTypes() As enuSymbolType = New enuSymbolType() {enuSymbolType.enuSymbolTypeStock} 'just download stock data
             Dim oOmniScans As COmniScans
             Dim nParentHandle As IntPtr
             Dim oBatchDownload As CBatchDownload
@@ -810,7 +810,7 @@ Public Class frmOmniScan
             'download the subscriptions data
             goOmniDataBatchDownload.DownloadBatch(Me.Handle.ToInt32, False, anDownloadSymbolTypes, anDownloadSymbolTypes.Length, False, True, False, Nothing, Nothing)
 
-            lblListsLastUpdated.Text = "Last Updated: " + goDBCD.SubscriptionsLastUpdatedLocalTime("US", enuSymbolType.Stock).ToString
+            lblListsLastUpdated.Text = "Last Updated: " + goDBCD.SubscriptionsLastUpdatedLocalTime("US", enuSymbolType.enuSymbolTypeStock).ToString
 
             ' Check all scans which are part of a scan group and also updates an NSBackground task which is not part of a group.
             nParentHandle = gnAppWindow
@@ -818,7 +818,7 @@ Public Class frmOmniScan
             ' it.
             gnAppWindow = Me.Handle
             Try
-                oOmniScans.UpdateLists(enuSymbolType.Stock, True, False, True)
+                oOmniScans.UpdateLists(enuSymbolType.enuSymbolTypeStock, True, False, True)
             Finally
                 gnAppWindow = nParentHandle
             End Try

@@ -68,14 +68,14 @@ Public Module modDataGlobal
             goDBCD = New CFileDatabase
             goDBCD.Initialize(gsRootPath, GlobalCountry, True, False, bNeedSub, False, bLoadDAWeekly)
 
-            mbIsFullOmniScan = (GlobalCountry() = ksSHADOW_COUNTRY AndAlso goDBCD.IsDatabaseInstalled(ksSHADOW_COUNTRY, ZenveLor.enuSymbolType.enuStock, True) AndAlso goGlobals.OmniDataFeedSelected)
+            mbIsFullOmniScan = (GlobalCountry() = ksSHADOW_COUNTRY AndAlso goDBCD.IsDatabaseInstalled(ksSHADOW_COUNTRY, ZenveLor.enuSymbolType.enuSymbolTypeStock, True) AndAlso goGlobals.OmniDataFeedSelected)
 
             ' In maintenance mode, the last complete date and the OmniScan install state are not
             ' read.
             If Not bMaintenance Then
-                If goDBCD.IsDatabaseInstalled(GlobalCountry, ZenveLor.enuSymbolType.enuStock, False) Then
-                    gdStocksLastCompleteDate = goDBCD.LastCompleteDate(GlobalCountry, ZenveLor.enuSymbolType.enuStock).Date
-                    gbOmniScanInstalled = COmniScans.IsInstalled(goDBCD.GetSymbolsDatabase(GlobalCountry, enuSymbolType.enuStock))
+                If goDBCD.IsDatabaseInstalled(GlobalCountry, ZenveLor.enuSymbolType.enuSymbolTypeStock, False) Then
+                    gdStocksLastCompleteDate = goDBCD.LastCompleteDate(GlobalCountry, ZenveLor.enuSymbolType.enuSymbolTypeStock).Date
+                    gbOmniScanInstalled = COmniScans.IsInstalled(goDBCD.GetSymbolsDatabase(GlobalCountry, enuSymbolType.enuSymbolTypeStock))
                 End If
             End If
 
@@ -225,8 +225,8 @@ Public Module modDataGlobal
 
         Try
 
-            If nSymbolType = enuSymbolType.enuMutualFundA Or nSymbolType = enuSymbolType.enuMutualFundB Then
-                nSymbolType = enuSymbolType.enuStock
+            If nSymbolType = enuSymbolType.enuSymbolTypeFund Or nSymbolType = enuSymbolType.enuSymbolTypeFund Then
+                nSymbolType = enuSymbolType.enuSymbolTypeStock
             End If
 
             If Not moListCachedTypes.Contains(nSymbolType) Then
@@ -248,8 +248,8 @@ Public Module modDataGlobal
         Dim sStack As String = String.Empty
 
         Try
-            If nSymbolType = enuSymbolType.enuMutualFundA Or nSymbolType = enuSymbolType.enuMutualFundB Then
-                nSymbolType = enuSymbolType.enuStock
+            If nSymbolType = enuSymbolType.enuSymbolTypeFund Or nSymbolType = enuSymbolType.enuSymbolTypeFund Then
+                nSymbolType = enuSymbolType.enuSymbolTypeStock
             End If
 
             If moListCachedTypes.Contains(nSymbolType) Then
@@ -286,8 +286,8 @@ Public Module modDataGlobal
         Dim sStack As String = String.Empty
 
         Try
-            If nSymbolType = enuSymbolType.enuMutualFundA Or nSymbolType = enuSymbolType.enuMutualFundB Then
-                nSymbolType = enuSymbolType.enuStock
+            If nSymbolType = enuSymbolType.enuSymbolTypeFund Or nSymbolType = enuSymbolType.enuSymbolTypeFund Then
+                nSymbolType = enuSymbolType.enuSymbolTypeStock
             End If
 
             LoadAllDataFiles("US", nSymbolType)
@@ -1051,10 +1051,10 @@ Public Module modDataGlobal
             ' correction bar then replaces the adjusted bar instead of being adjusted again.
             ' Correction bars were already adjusted for later split files when the cache was
             ' loaded.
-            If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSplitAdjusted Then ApplySplits(tSymbol, atBars, nNumBars)
+            If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeFund Then ApplySplits(tSymbol, atBars, nNumBars)
             ' And binds tighter than OrElse. This reads as: a stock with dividend adjustment on,
             ' or a dividend-adjusted type with distribution adjustment on.
-            If tSymbol.nType = enuSymbolType.enuStock And goGlobals.OmniDataDividendsAdjustment OrElse tSymbol.nType = enuSymbolType.enuDividendAdjusted And goGlobals.OmniDataDistributionsAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
+            If tSymbol.nType = enuSymbolType.enuSymbolTypeStock And goGlobals.OmniDataDividendsAdjustment OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeFund And goGlobals.OmniDataDistributionsAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
             ApplyCorrections(tSymbol, False, Date.MinValue, atBars, nNumBars)
 
             ' Trimmed only after corrections, because corrections can insert or delete bars. The
@@ -1136,7 +1136,7 @@ Public Module modDataGlobal
             Next nIdx
 
             If bApplyCachedData Then
-                If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSplitAdjusted Then ApplySplits(tSymbol, atBars, nNumBars)
+                If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeFund Then ApplySplits(tSymbol, atBars, nNumBars)
                 If goGlobals.OmniDataDividendsAdjustment OrElse goGlobals.OmniDataDistributionsAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
                 ApplyCorrections(tSymbol, False, Date.MinValue, atBars, nNumBars)
             End If
@@ -1232,7 +1232,7 @@ Public Module modDataGlobal
             Next nIdx
 
             If bApplyCachedData Then
-                If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSplitAdjusted Then ApplySplits(tSymbol, atBars, nNumBars)
+                If goGlobals.OmniDataSplitAdjustment OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeFund Then ApplySplits(tSymbol, atBars, nNumBars)
                 If goGlobals.OmniDataDividendsAdjustment OrElse goGlobals.OmniDataDistributionsAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
                 ApplyCorrections(tSymbol, False, Date.MinValue, atBars, nNumBars)
             End If

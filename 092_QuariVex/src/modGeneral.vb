@@ -204,7 +204,7 @@ Public Module modGeneral
             If Not moTranslation Is Nothing Then
                 ' OmniCode symbols are looked up with a different first argument and an empty
                 ' second argument. Every other symbol type uses the same fixed pair.
-                If nSymbolType = enuSymbolType.enuOmniCode Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeInvalid Then
                     '--- use the custom code path (no context necessary except the code, ISIN or NSI, itself)
                     VendorSymbol = moTranslation.VendorSymbol("14", "", sSymbol, sCountry, sExchange, nSymbolType)
                 Else

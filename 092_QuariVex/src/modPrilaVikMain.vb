@@ -52,10 +52,8 @@ Public Module modPrilaVikMain
   Public gnFLAppWindow As IntPtr 'COMPONENT: Gets the window handle of ADVFEED3 
   Public gbServerScans As Boolean        'Server Scans flag, see COSMgmt!!
 
-  Public gnAdminMessageId As Integer
   Public gsAdminMessageTitle As String = ""
   Public gsAdminMessageText As String = ""
-  Public gsComputerId As String = ""
 
   Public goSymbolListManager As CSymbolListManager
   Public goGroupsManager As CCustomGroupManager
@@ -74,8 +72,6 @@ Public Module modPrilaVikMain
   Friend mnTranslation As Integer
   Friend gctlOmniScans As ctlOmniScans  '/ Reference to both OmniScans and OmniScansV2 controls.
   Friend goSecurity As CSecurity
-  Friend gsDalrizaINI As String
-  Friend gsOmniDataINI As String
   Friend goSignalWatch As IOTSignalWatch
 #End Region
 

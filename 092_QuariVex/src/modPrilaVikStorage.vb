@@ -38,23 +38,23 @@ Public Module modPrilaVikStorage
 				' If FilterNativeException accepts the thrown exception, it is logged and the
 				' function returns Nothing. If not, the exception reaches the caller. The same
 				' pattern applies to every routine in this module.
-				Case enuSymbolType.enuStock, enuSymbolType.enuIndex, enuSymbolType.enuGroup, enuSymbolType.enuIndustryGroup, _
-					enuSymbolType.enuCustomGroup
+				Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeGroup, enuSymbolType.enuSymbolTypeGroup, _
+					enuSymbolType.enuCustomBasket
 
 					Return "Stocks"
 
-				Case enuSymbolType.enuFund
+				Case enuSymbolType.enuSymbolTypeFund
 					Return "Funds"
 
-				Case enuSymbolType.enuContract, enuSymbolType.enuCommodity
+				Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeCommodity
 					Return "Futures"
-				Case enuSymbolType.enuFOREX
+				Case enuSymbolType.enuSymbolTypeForex
 					Return "FOREX"
-				Case enuSymbolType.enuOption
+				Case enuSymbolType.enuSymbolTypeOption
 					Return "Options"
-				Case enuSymbolType.enuOptionable
+				Case enuSymbolType.enuSymbolTypeOptionableEquity
 					Return "Optionables"
-				Case enuSymbolType.enuOptionableV2
+				Case enuSymbolType.enuSymbolTypeOptionableEquityV2
 					Return "OptionablesV2"
 
 				Case Else
@@ -81,31 +81,31 @@ Public Module modPrilaVikStorage
 			' separate lists. enuIndustryGroup and enuCommodity have no case here and throw.
 			Select Case nType
 
-				Case enuSymbolType.enuStock
+				Case enuSymbolType.enuSymbolTypeStock
 					Return "Stocks"
 
-				Case enuSymbolType.enuIndex
+				Case enuSymbolType.enuSymbolTypeIndex
 					Return "Indexes"
 
-				Case enuSymbolType.enuFund
+				Case enuSymbolType.enuSymbolTypeFund
 					Return "Funds"
 
-				Case enuSymbolType.enuContract
+				Case enuSymbolType.enuSymbolTypeFuture
 					Return "Futures"
 
-				Case enuSymbolType.enuGroup
+				Case enuSymbolType.enuSymbolTypeGroup
 					Return "Groups"
 
-				Case enuSymbolType.enuCustomGroup
+				Case enuSymbolType.enuCustomBasket
 					Return "CustomGroups"
 
-				Case enuSymbolType.enuFOREX
+				Case enuSymbolType.enuSymbolTypeForex
 					Return "FOREX"
-				Case enuSymbolType.enuOption
+				Case enuSymbolType.enuSymbolTypeOption
 					Return "Options"
-				Case enuSymbolType.enuOptionable
+				Case enuSymbolType.enuSymbolTypeOptionableEquity
 					Return "Optionables"
-				Case enuSymbolType.enuOptionableV2
+				Case enuSymbolType.enuSymbolTypeOptionableEquityV2
 					Return "OptionablesV2"
 
 				Case Else
@@ -135,25 +135,25 @@ Public Module modPrilaVikStorage
 				' this is not the inverse of SymbolTypeToList for every type: enuIndex goes to
 				' "Stocks" and comes back as enuStock.
 				Case "STOCKS", "INDEXES", "GROUPS"
-					Return enuSymbolType.enuStock
+					Return enuSymbolType.enuSymbolTypeStock
 
 				Case "FUNDS"
-					Return enuSymbolType.enuFund
+					Return enuSymbolType.enuSymbolTypeFund
 
 				Case "FUTURES"
-					Return enuSymbolType.enuContract
+					Return enuSymbolType.enuSymbolTypeFuture
 
 				Case "OPTIONS"
-					Return enuSymbolType.enuOption
+					Return enuSymbolType.enuSymbolTypeOption
 
 				Case "OPTIONABLES"
-					Return enuSymbolType.enuOptionable
+					Return enuSymbolType.enuSymbolTypeOptionableEquity
 
 				Case "OPTIONABLESV2"
-					Return enuSymbolType.enuOptionableV2
+					Return enuSymbolType.enuSymbolTypeOptionableEquityV2
 
 				Case "FOREX"
-					Return enuSymbolType.enuFOREX
+					Return enuSymbolType.enuSymbolTypeForex
 
 				Case Else
 					Throw New Exception("Invalid symbol type.")
@@ -179,44 +179,44 @@ Public Module modPrilaVikStorage
 				' The match ignores case. The "OPTIONS\..." names are the same folders
 				' SymbolTypeToPath builds for the option types.
 				Case "STOCKS", "ETFS"
-					Return enuSymbolType.enuStock
+					Return enuSymbolType.enuSymbolTypeStock
 
 				Case "INDEXES"
-					Return enuSymbolType.enuIndex
+					Return enuSymbolType.enuSymbolTypeIndex
 
 				Case "FUNDS A-L", "FUNDS M-Z"
-					Return enuSymbolType.enuFund
+					Return enuSymbolType.enuSymbolTypeFund
 
 				Case "FUTURES", "CONTRACTS", "CONTINUOUS CONTRACTS"
-					Return enuSymbolType.enuContract
+					Return enuSymbolType.enuSymbolTypeFuture
 
 				Case "OPTIONS", "OPTIONS\CONTRACTS"
-					Return enuSymbolType.enuOption
+					Return enuSymbolType.enuSymbolTypeOption
 
 				Case "OPTIONABLES", "OPTIONS\OPTIONABLES"
-					Return enuSymbolType.enuOptionable
+					Return enuSymbolType.enuSymbolTypeOptionableEquity
 
 				Case "OPTIONABLESV2", "OPTIONS\OPTIONABLESV2"
-					Return enuSymbolType.enuOptionableV2
+					Return enuSymbolType.enuSymbolTypeOptionableEquityV2
 
 				Case "COMMODITIES"
 					Return enuSymbolType.enuCurrency
 
 				Case "GROUPS", "SECTORS"
-					Return enuSymbolType.enuGroup
+					Return enuSymbolType.enuSymbolTypeGroup
 
 				Case "CUSTOMGROUPS"
-					Return enuSymbolType.enuCustomGroup
+					Return enuSymbolType.enuCustomBasket
 
 				Case "FOREX"
-					Return enuSymbolType.enuFOREX
+					Return enuSymbolType.enuSymbolTypeForex
 
 				Case Else
 					' Any other list name that contains "group", in any case, maps to
 					' enuGroup. "CUSTOMGROUPS" is matched above, so it never reaches this
 					' fallback.
 					If InStr(sList, "GROUP", CompareMethod.Text) > 0 Then
-						Return enuSymbolType.enuGroup
+						Return enuSymbolType.enuSymbolTypeGroup
 					End If
 					Throw New Exception("Invalid symbol type.")
 
@@ -234,20 +234,20 @@ Public Module modPrilaVikStorage
 
 		Try
 			Select Case nType
-				Case enuSymbolType.enuStock, enuSymbolType.enuIndex, enuSymbolType.enuGroup, enuSymbolType.enuIndustryGroup, _
-					enuSymbolType.enuCustomGroup
+				Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeGroup, enuSymbolType.enuSymbolTypeGroup, _
+					enuSymbolType.enuCustomBasket
 					Return "Stocks"
 
-				Case enuSymbolType.enuFund
+				Case enuSymbolType.enuSymbolTypeFund
 					Return "Funds"
 
-				Case enuSymbolType.enuContract, enuSymbolType.enuCommodity
+				Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeCommodity
 					Return "Futures"
 
-				Case enuSymbolType.enuFOREX
+				Case enuSymbolType.enuSymbolTypeForex
 					Return "FOREX"
 
-				Case enuSymbolType.enuOption, enuSymbolType.enuOptionable, enuSymbolType.enuOptionableV2
+				Case enuSymbolType.enuSymbolTypeOption, enuSymbolType.enuSymbolTypeOptionableEquity, enuSymbolType.enuSymbolTypeOptionableEquityV2
 					Return "Options"
 
 				Case Else
@@ -279,11 +279,11 @@ Public Module modPrilaVikStorage
 
 			' The option types share the "Options" root and are split into subfolders.
 			' Example: enuOptionable gives "Options\Optionables".
-			If nType = enuSymbolType.enuOptionable Then
+			If nType = enuSymbolType.enuSymbolTypeOptionableEquity Then
 				sPath = sPath & "\Optionables"
-			ElseIf nType = enuSymbolType.enuOptionableV2 Then
+			ElseIf nType = enuSymbolType.enuSymbolTypeOptionableEquityV2 Then
 				sPath = sPath & "\OptionablesV2"
-			ElseIf nType = enuSymbolType.enuOption Then
+			ElseIf nType = enuSymbolType.enuSymbolTypeOption Then
 				sPath = sPath & "\Contracts"
 			End If
 
@@ -305,25 +305,25 @@ Public Module modPrilaVikStorage
 		Dim sErrDesc As String = String.Empty
 		Try
 			Select Case nType
-				Case enuSymbolType.enuStock, enuSymbolType.enuIndex, enuSymbolType.enuGroup, enuSymbolType.enuIndustryGroup, _
-					enuSymbolType.enuCustomGroup
+				Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeGroup, enuSymbolType.enuSymbolTypeGroup, _
+					enuSymbolType.enuCustomBasket
 
 					Return "Stocks"
 
-				Case enuSymbolType.enuFund
+				Case enuSymbolType.enuSymbolTypeFund
 					Return "Funds"
 
-				Case enuSymbolType.enuContract, enuSymbolType.enuCommodity
+				Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeCommodity
 					Return "Futures"
 
-				Case enuSymbolType.enuFOREX
+				Case enuSymbolType.enuSymbolTypeForex
 					Return "FOREX"
 
-				Case enuSymbolType.enuOption
+				Case enuSymbolType.enuSymbolTypeOption
 					Return "Options"
-				Case enuSymbolType.enuOptionable
+				Case enuSymbolType.enuSymbolTypeOptionableEquity
 					Return "Options Modeling Data"
-				Case enuSymbolType.enuOptionableV2
+				Case enuSymbolType.enuSymbolTypeOptionableEquityV2
 					Return "Options 2 Modeling Data "
 
 				Case Else
@@ -351,8 +351,8 @@ Public Module modPrilaVikStorage
 
 				' Only indexes and groups are stored in stock files. Every other type,
 				' including industry and custom groups, is returned unchanged.
-				Case enuSymbolType.enuIndex, enuSymbolType.enuGroup
-					SymbolTypeToFileType = enuSymbolType.enuStock
+				Case enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeGroup
+					SymbolTypeToFileType = enuSymbolType.enuSymbolTypeStock
 
 				Case Else
 					SymbolTypeToFileType = nType
@@ -564,18 +564,18 @@ Public Module modPrilaVikStorage
 
 		Try
 			Select Case nType
-				Case enuSymbolType.enuFund
+				Case enuSymbolType.enuSymbolTypeFund
 					Return enuPriceType.enuClose
 
-				Case enuSymbolType.enuStock
+				Case enuSymbolType.enuSymbolTypeStock
 					Return enuPriceType.enuOHLC
 
-				Case enuSymbolType.enuOption
+				Case enuSymbolType.enuSymbolTypeOption
 					Return enuPriceType.enuOptionQuote
 
-				Case enuSymbolType.enuOptionable
+				Case enuSymbolType.enuSymbolTypeOptionableEquity
 					Return enuPriceType.enuOptionableStats
-				Case enuSymbolType.enuOptionableV2
+				Case enuSymbolType.enuSymbolTypeOptionableEquityV2
 					Return enuPriceType.enuOptionableStatsV2
 				Case Else
 					Return enuPriceType.enuOHLC
@@ -1119,7 +1119,7 @@ Public Module modPrilaVikStorage
 		Try
 			' True only for contract-type symbols ending in "..". The same text under any
 			' other type returns False.
-			Return tSymbol.nType = enuSymbolType.enuContract AndAlso tSymbol.sSymbol.ToUpper.EndsWith("..")
+			Return tSymbol.nType = enuSymbolType.enuSymbolTypeFuture AndAlso tSymbol.sSymbol.ToUpper.EndsWith("..")
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
 			LogError(ex, Err.Number, Err.Description, _
 				ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDesc, False)

@@ -33,7 +33,7 @@ Public Module modPrimateUtils
     ' exception propagates to the caller. If it is caught and logged, the function ends without a
     ' Return and yields Nothing.
     Try
-      If nSymbolType = enuSymbolType.FUTURE Then
+      If nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
         If modPrilaVikStorage.IsPrimateContinuousContract(sSymbol) Then
           Return modPrilaVikStorage.GetPrimateContinuousContractBase(sSymbol) & ".."
         Else

@@ -272,7 +272,7 @@ Friend Module modSplitUtils
         atBarData(i).tQuote.fClose *= fSplitRatio
         ' Example: a ratio of 0.5 halves each price and doubles the volume, so price times volume
         ' stays the same. Futures volume is left as it is.
-        If nType <> enuSymbolType.FUTURE Then atBarData(i).tQuote.fVolume /= fSplitRatio
+        If nType <> enuSymbolType.enuSymbolTypeFuture Then atBarData(i).tQuote.fVolume /= fSplitRatio
       End If
     Next i
     ' Returns -1 even when no bar precedes the split date and nothing changed.

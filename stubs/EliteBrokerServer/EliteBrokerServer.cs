@@ -175,8 +175,7 @@ namespace EliteBrokerServer
             int nPort = args.Length > 0 ? int.Parse(args[0]) : 8741;
             var oHost = Start(nPort);
             Console.WriteLine("Elite broker stand-in on net.tcp://127.0.0.1:{0}/EliteBroker", nPort);
-            Console.ReadLine();
-            oHost.Close();
+            System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
         }
     }
 }

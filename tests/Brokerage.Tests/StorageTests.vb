@@ -13,12 +13,15 @@ Public Class StorageTests
         oAccount.AccountNumber = "G-1"
         oAccount.TaxType = IAccount.enuTaxType.enuTaxDeferred
         oAccount.OpeningBalance = 25000
-        oAccount.CurrentCash = 24000
+        oAccount.CurrentCash = 25000
         oAccount.Commissions.CommissionStocks = 4.95
         oAccount.AddTransaction(#1/2/2025#, IAccount.enuTransactionType.enuDeposit, 25000, "opening")
         oAccount.AddTransaction(#2/3/2025#, IAccount.enuTransactionType.enuWithdrawal, 1000, "rent")
 
         Dim oStore As New CAccountDatabase("Paper", oDB)
+        oStore.Add(oAccount)
+        ' Storing it again replaces the stored account.
+        oAccount.CurrentCash = 24000
         oStore.Add(oAccount)
         Dim colAccounts As IAccountCollection = New CAccountCollection
         Call New CAccountDatabase("Paper", oDB).Load(colAccounts)
@@ -27,6 +30,7 @@ Public Class StorageTests
 
         Assert.Equal("", ErrorLog())
         Assert.Equal(0, colOther.NumAccounts)
+        Assert.Equal(1, colAccounts.NumAccounts)
         Dim oRead As IAccount = colAccounts("Growth")
         Assert.Equal("G-1", oRead.AccountNumber)
         Assert.Equal(IAccount.enuTaxType.enuTaxDeferred, oRead.TaxType)

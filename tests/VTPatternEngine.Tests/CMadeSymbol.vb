@@ -11,7 +11,7 @@ Public Class CMadeSymbol
     Inherits CMadeDP
 
     Private ReadOnly moPeriod As New CPeriod
-    Private moProfitData As IProfitData = New CProfitData With {.SymbolType = enuSymbolType.enuSymbolTypeStock}
+    Private moProfitData As IProfitData = New CProfitData With {.SymbolType = enuSymbolType.enuSymbolTypeStock, .PriceFactor = 1}
 
     Public Sub New(ByVal aafOHLC()() As Single)
         MyBase.New(aafOHLC)

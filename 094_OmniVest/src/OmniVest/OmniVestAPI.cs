@@ -197,10 +197,10 @@ namespace OmniVest
             // NS error code applies. For example, "Invalid password" matches "PASSWORD".
             string uPPER = exception.Message.ToUpper();
             if( ( CNSException.IsNSError( exception, ref enuNSError ) ) &&
-                ( ( enuNSError == enuNSError.Invalid_Login ) ||
-                  ( enuNSError == enuNSError.Password_Invalid ) ||
-                  ( ( enuNSError == enuNSError.CMD_Denied_Not_Entitled ) ||
-                    ( enuNSError == enuNSError.CMD_Denied_Not_Entitled_Exchange ) ) ) )
+                ( ( enuNSError == enuNSError.enuInvalidUserPassword ) ||
+                  ( enuNSError == enuNSError.enuInvalidUserPassword ) ||
+                  ( ( enuNSError == enuNSError.enuNotEntitled ) ||
+                    ( enuNSError == enuNSError.enuNotEntitled ) ) ) )
                return true;
 
             return ( ( uPPER.Contains( "USER" ) || ( uPPER.Contains( "PASSWORD" ) || uPPER.Contains( "ACCOUNT" ) ) ) || uPPER.Contains( "ENTITL" ) );
@@ -1622,7 +1622,9 @@ namespace OmniVest
 
                   strServerAddress = string.Format( "net.tcp://{0}/OmniVest/tcp", strServer );
 
-                  moProxy = new OmniVestServerChannel( ic, "OmniVestServerTcp", strServerAddress, m_timeout );
+                  // No endpoint configuration ships, so the binding is given here, with the
+                  // timeout for open, receive and send.
+                  moProxy = new OmniVestServerChannel( ic, new NetTcpBinding( SecurityMode.None ) { OpenTimeout = m_timeout, ReceiveTimeout = m_timeout, SendTimeout = m_timeout }, new EndpointAddress( strServerAddress ) );
 
                   string sServerVersion, sServerMinVersion;
                   moProxy.Server.Connect( out sServerVersion, out sServerMinVersion );

@@ -201,7 +201,7 @@ namespace OmniVest
         {
             get
             {
-                return this.Action == IOrder.enuOrderAction.Buy || this.Action == IOrder.enuOrderAction.SellShort;
+                return this.Action == IOrder.enuOrderAction.enuBuy || this.Action == IOrder.enuOrderAction.enuSellShort;
             }
         }
 

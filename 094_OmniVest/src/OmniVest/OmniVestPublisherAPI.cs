@@ -210,10 +210,10 @@ namespace OmniVest
 					// Bad User or Password
 					// or
 					// Expired License / Offering
-					if (nErrorCode == enuNSError.ERROR_NO_SUCH_LOGIN ||
-						nErrorCode == enuNSError.ERROR_INVALID_PASSWORD ||
-						nErrorCode == enuNSError.ERROR_LLIN_INACTIVE ||
-						nErrorCode == enuNSError.ERROR_LLIN_EXPIRED)
+					if (nErrorCode == enuNSError.enuInvalidUserPassword ||
+						nErrorCode == enuNSError.enuInvalidUserPassword ||
+						nErrorCode == enuNSError.enuAccessDenied ||
+						nErrorCode == enuNSError.enuAccessDenied)
 					{
 						return true;
 					}
@@ -1162,7 +1162,8 @@ namespace OmniVest
 			//
 			oCallbackContext = new InstanceContext(this);
 			string endPointAddress = string.Format("net.tcp://{0}/OmniVestPublisher/tcp", m_server);
-			moProxy = new OmniVestPublisherServerChannel(oCallbackContext, "OmniVestPublisherServerTcp", endPointAddress);
+			// No endpoint configuration ships, so the binding is given here.
+			moProxy = new OmniVestPublisherServerChannel(oCallbackContext, new NetTcpBinding(SecurityMode.None), new EndpointAddress(endPointAddress));
 			string serverVersion;
 			string minimumClientVersion;
 			moProxy.Server.Connect(out serverVersion, out minimumClientVersion);

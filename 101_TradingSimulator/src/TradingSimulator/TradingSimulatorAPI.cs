@@ -365,10 +365,10 @@ namespace TradingSimulator
                 string sMessage = exception.Message.ToUpper();
 
                 return (CNSException.IsNSError(exception, ref eErrorResult) && (
-                    eErrorResult == enuNSError.USER_UNKNOWN ||
-                    eErrorResult == enuNSError.PASS_WRONG ||
-                    eErrorResult == enuNSError.ACCT_NOTENTITLED ||
-                    eErrorResult == enuNSError.ACCT_SUSPENDED)) ||
+                    eErrorResult == enuNSError.enuInvalidUserPassword ||
+                    eErrorResult == enuNSError.enuInvalidUserPassword ||
+                    eErrorResult == enuNSError.enuNotEntitled ||
+                    eErrorResult == enuNSError.enuAccessDenied)) ||
                     sMessage.Contains("USER") ||
                     sMessage.Contains("PASSWORD") ||
                     sMessage.Contains("ACCOUNT") ||
@@ -937,7 +937,8 @@ namespace TradingSimulator
 
                     oInstanceContext = new InstanceContext(this);
                     string sEndPoint = string.Format("net.tcp://{0}/TradingSimulatorService/tcp", sServer);
-                    moProxy = new TradingSimulatorServerChannel(oInstanceContext, "TradingSimulatorServiceTcp", sEndPoint);
+                    // No endpoint configuration ships, so the binding is given here.
+                    moProxy = new TradingSimulatorServerChannel(oInstanceContext, new NetTcpBinding(SecurityMode.None), new EndpointAddress(sEndPoint));
                     Login();
                     modOTError.Log("Connect to {0} succeeded.", sServer);
                     m_connectedServer = sServer;

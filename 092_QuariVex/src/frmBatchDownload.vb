@@ -1,0 +1,6 @@
+Option Strict Off
+Option Explicit On
+
+Public Class frmBatchDownload
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,53 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports GatewayServer
+
+''' <summary>
+''' A program folder of its own for a test, with the error log and the progress object handed in
+''' as the program's launcher does through CBaseLib, and the gateway's stand-in on 127.0.0.1: the
+''' folder's Database\VTWeb.INI names the gateway; ServerRouting.ini and VTWeb.INI point the
+''' service clients at their servers' stand-ins.
+''' </summary>
+Public NotInheritable Class ProgramFolder
+    Implements IDisposable
+
+    Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "serviceclients-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly moGateway As New CGatewayServer
+
+    Public Shared Function FreePort() As Integer
+        Dim oListener As New TcpListener(IPAddress.Loopback, 0)
+        oListener.Start()
+        FreePort = CType(oListener.LocalEndpoint, IPEndPoint).Port
+        oListener.Stop()
+    End Function
+
+    ''' <summary>sRouting and sWeb: the lines of ServerRouting.ini and of VTWeb.INI beside [OmniData].</summary>
+    Public Sub New(ByVal sRouting As String, ByVal sWeb As String)
+        Dim nGatewayPort As Integer = FreePort()
+
+        Directory.CreateDirectory(Path.Combine(Dir, "Database"))
+        File.WriteAllText(Path.Combine(Dir, "Database", "VTWeb.INI"), "[OmniData]" & vbCrLf & "Gateway1=127.0.0.1:" & nGatewayPort & vbCrLf & sWeb)
+        File.WriteAllText(Path.Combine(Dir, "ServerRouting.ini"), sRouting)
+        VelnoMex.modAppUtils.AppPath = Dir
+        Dim oBusy As New VelnoMex.CBusy
+        Call New ZenveLor.CBaseLib().InitError(Dir, "ServiceClients.log", oBusy, oBusy)
+        moGateway.Start(nGatewayPort, Array.ConvertAll(CGatewayServer.PortKeys, Function(sKey) FreePort()))
+    End Sub
+
+    ''' <summary>Lets the window messages that the clients post to their thread (callbacks, events) run until bDone.</summary>
+    Public Shared Function PumpUntil(ByVal bDone As Func(Of Boolean)) As Boolean
+        Dim dEnd As Date = Now.AddSeconds(30)
+        Do Until bDone()
+            If Now > dEnd Then Return False
+            Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moGateway.Stop()
+    End Sub
+
+End Class

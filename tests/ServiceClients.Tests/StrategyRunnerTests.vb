@@ -1,0 +1,75 @@
+Imports System.IO
+Imports ICSharpCode.SharpZipLib.Zip
+Imports StrategyRunner
+Imports StrategyRunnerServerStandIn
+Imports TELDAREL
+Imports Xunit
+
+''' <summary>
+''' 098's StrategyRunnerAPI against the signals server's stand-in, reached through ServerRouting.ini
+''' [EliteTrader] ForceServer after the gateway login, as 004's CStrategyRunnerManager starts it
+''' (mode dmAuto); the upload page comes from VTWeb.INI [SignalsServer] UploadStrategyURL.
+''' </summary>
+Public Class StrategyRunnerTests
+    Implements IDisposable
+
+    Private ReadOnly mnPort As Integer = ProgramFolder.FreePort()
+    Private ReadOnly mnUploadPort As Integer = ProgramFolder.FreePort()
+    Private ReadOnly moFolder As New ProgramFolder("[EliteTrader]" & vbCrLf & "ForceServer=127.0.0.1:" & mnPort & vbCrLf,
+                                                   "[SignalsServer]" & vbCrLf & "UploadStrategyURL=http://127.0.0.1:" & mnUploadPort & "/UploadStrategy.aspx" & vbCrLf)
+    Private ReadOnly moServer As New StrategyRunnerServerHost(mnPort, mnUploadPort, Path.Combine(moFolder.Dir, "Server"))
+    Private ReadOnly moAPI As New StrategyRunnerAPI
+
+    Public Sub New()
+        moAPI.Initialize("trader", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
+    End Sub
+
+    ''' <summary>
+    ''' The API is dropped without Disconnect, whose Close of the duplex channel Mono lets run out a
+    ''' minute.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moAPI.Dispose()
+        moServer.Dispose()
+        moFolder.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Upload: the strategy and its profile zipped, posted to the upload page (the stand-in stores
+    ''' the very bytes the client zipped), the strategy registered; finalized, it is the user's.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadedStrategyArrivesWholeAndBecomesTheUsers()
+        Dim sStrategy As String = Path.Combine(moFolder.Dir, "Swing.ots")
+        Dim sProfile As String = Path.Combine(moFolder.Dir, "Stocks.otp")
+        File.WriteAllBytes(sStrategy, New Byte() {1, 2, 3, 4, 5})
+        File.WriteAllText(sProfile, "profile")
+
+        Dim nId As Integer = moAPI.UploadStrategy(sStrategy, "Swing", sProfile, Path.Combine(moFolder.Dir, "VBA"), False, New String() {}, "<StrategyInfo Name=""Swing"" Periodicity=""Daily"" Direction=""Long""/>")
+
+        Assert.True(moAPI.Connected)
+        Assert.NotEqual(0, nId)
+        moAPI.FinalyzeStrategyUpload(nId, "Swing", "Portfolio", False)
+        Dim sSent As String = Path.Combine(moFolder.Dir, "StrategyRunner", "Temp", "Swing.zip")
+        Assert.Equal(File.ReadAllBytes(sSent), File.ReadAllBytes(moServer.Service.StrategyFiles(nId)))
+        Using oZip As New ZipFile(sSent)
+            Assert.Equal(New String() {"Strategies\Swing.ots", "Profiles\Swing.otp"}, oZip.Cast(Of ZipEntry).Select(Function(o) o.Name).ToArray())
+        End Using
+        Assert.True(ProgramFolder.PumpUntil(Function() moAPI.StrategyId("Swing") = nId))
+        Assert.Equal("Long", moAPI.GetStrategy(nId).Direction)
+    End Sub
+
+    ''' <summary>The server's refusal of a login is a bad-credentials error.</summary>
+    <Fact>
+    Public Sub RefusedLoginIsABadCredentialsError()
+        Dim oAPI As New StrategyRunnerAPI
+        oAPI.Initialize("", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
+
+        Dim oEx As Exception = Record.Exception(Sub() oAPI.Connect())
+
+        Assert.NotNull(oEx)
+        Assert.True(StrategyRunnerAPI.IsBadCredentialsException(oEx))
+        Assert.False(oAPI.Connected)
+    End Sub
+
+End Class
