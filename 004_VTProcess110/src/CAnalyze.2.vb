@@ -309,11 +309,11 @@ Partial Public Class CAnalyze
         ' "(none)" and "(all)" are matched case-insensitively, and an empty or blank value means
         ' all strategies.
         If StrComp(sStrategies, "(none)", CompareMethod.Text) = 0 Then
-            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.anNone
+            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.enuNone
         ElseIf StrComp(sStrategies, "(all)", CompareMethod.Text) = 0 Or Len(sStrategies) = 0 Then
-            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.anAll
+            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.enuAll
         Else
-            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.anSubset
+            tSettings.nAnalyzedStrategies = enuAnalyzedStrategies.enuSpecified
             ' One trailing backslash is dropped so Split yields no empty last name. For example,
             ' "A\B\" gives {"A","B"}.
             If Len(sStrategies) > 1 Then
@@ -336,7 +336,7 @@ Partial Public Class CAnalyze
                 Exit Sub
             End If
             ' In realtime training mode the focus-list membership check is skipped.
-            If goGlobals.Mode <> enuMode.RTTraining Then
+            If goGlobals.Mode <> enuMode.GAME_MODE Then
                 If Not moSymbol.SymbolExistsInFL(msSymbol, False) Then
                     Exit Sub
                 End If
@@ -350,9 +350,9 @@ Partial Public Class CAnalyze
             ' Analysis runs once the data load is done, for EOD or test profiles, or during any of
             ' the three neural-network passes. bForce overrides all of these.
             bDoIt = (moData.DataLoadDone Or goProfile.IsEODProfile Or goProfile.IsTestProfile Or _
-                      nTrainingPass = enuNeuralNetworkPass.nn1BuildingData Or _
-                      nTrainingPass = enuNeuralNetworkPass.nn2Training Or _
-                      nTrainingPass = enuNeuralNetworkPass.nn3Evaluate)
+                      nTrainingPass = enuNeuralNetworkPass.enuCollectData Or _
+                      nTrainingPass = enuNeuralNetworkPass.enuTrain Or _
+                      nTrainingPass = enuNeuralNetworkPass.enuCollectDataFinalize)
             ' Options data is refreshed before ResetOffset and RunSignals so the signals see
             ' current options values.
             If bDoIt Or bForce Then
@@ -388,10 +388,10 @@ Partial Public Class CAnalyze
             ' When a full backtest is due, it reruns every period with force and returns early.
             ' The single-period run, setup columns and client notifications below are then
             ' skipped.
-            If moData.DataLoadDone Or goProfile.ProfileMode = enuProfileMode.Backtest Then
+            If moData.DataLoadDone Or goProfile.ProfileMode = enuProfileMode.enuTest Then
                 If NeedToTest() Then
                     ResetOffset()
-                    RunSignals(True, enuNeuralNetworkPass.nnNone, False)
+                    RunSignals(True, enuNeuralNetworkPass.enuAnalyze, False)
                     Exit Sub
                 End If
             End If
@@ -485,10 +485,10 @@ Partial Public Class CAnalyze
         ' Options data is refreshed only for realtime profiles, for stocks and futures. Modeling
         ' data update must be on and the strategy manager must use options.
         If goProfile.IsRTProfile Then
-            If (mnSymbolType = enuSymbolType.Stock) OrElse (mnSymbolType = enuSymbolType.Futures) Then
+            If (mnSymbolType = enuSymbolType.enuSymbolTypeStock) OrElse (mnSymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                 ' We don't need to waste time updating this data for the RT 
                 ' Engine models which don't even use options as yet.
-                If goGlobals.ModelingDataUpdate = enuModelingDataUpdate.myOn Then
+                If goGlobals.ModelingDataUpdate = enuModelingDataUpdate.enuOnFirstUse Then
                     ' DirectCast throws if goVote is not a CStrategyManager. Any such exception
                     ' goes to the caller, because this method has no handler of its own.
                     If DirectCast(goVote, CStrategyManager).UsesOptions Then

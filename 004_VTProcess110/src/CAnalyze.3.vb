@@ -35,7 +35,7 @@ Partial Public Class CAnalyze
 			
 			' Outside NB simulation, symbols that SymbolExistsInFL does not report get no
 			' setup columns.
-			If goGlobals.Mode <> enuMode.enuModeSimulateNB AndAlso moSymbol.SymbolExistsInFL(msSymbol, False) = False Then Return
+			If goGlobals.Mode <> enuMode.SIMULATION_MODE AndAlso moSymbol.SymbolExistsInFL(msSymbol, False) = False Then Return
 			
 			'CLEAR OUT ARRAY IF PROFILE HAS BEEN UPDATED
 			If goProfile.ChangedData <> mdUpdatedData Then
@@ -130,7 +130,7 @@ Partial Public Class CAnalyze
 		' Fields are cleared only when the timeframe is re-tested; a Sampled profile first
 		' reduces the bars.
 		If bAnalyzeTimeframe Then
-			If goProfile.ProfileMode = enuProfileMode.Sampled Then
+			If goProfile.ProfileMode = enuProfileMode.enuTest Then
 				moData.ReduceBars(False, True)
 			End If
 			
@@ -154,12 +154,12 @@ Partial Public Class CAnalyze
 			goVote.DeleteSymbolOrders(goProfile.Name, msSymbol, msCountry, mnSymbolType, True, False)
 			
 			'NEURAL NETWORK TRAINING, PASS 1. If bOptimize is true, previous pass (2). If it is false, this is regular analysis already completed.
-			If tSettings.nPass = enuNeuralNetworkPass.Sampling Then
+			If tSettings.nPass = enuNeuralNetworkPass.enuCollectData Then
 				
 				' The Sampling pass makes one call with no data and periodicity -100, then
 				' switches to Training, so every period below runs as Training.
 				goVote.Analyze(Nothing, -100, 1, 0, 0, False, tSettings, moSymbol, Nothing, Nothing, Nothing)
-				tSettings.nPass = enuNeuralNetworkPass.Training
+				tSettings.nPass = enuNeuralNetworkPass.enuTrain
 				
 			End If
 			
@@ -169,7 +169,7 @@ Partial Public Class CAnalyze
 				
 				If oPeriod.Analyze Then
 				
-					If goGlobals.Mode = enuMode.enuModeSimulateLab Then
+					If goGlobals.Mode = enuMode.LAB_MODE Then
 						' In lab simulation, periods ordered below the main periodicity and
 						' compression are skipped; the setup columns at the end of the loop
 						' are skipped for them too.
@@ -188,7 +188,7 @@ Partial Public Class CAnalyze
 					' optimizes makes the analysis fields save once after the loop.
 					bUpdatingFL = bUpdatingFL Or bAnalyzeTimeframe Or tSettings.bOptimized
 					
-					If goGlobals.ChartSpeed = enuChartSpeed.Slow OrElse goProfile.ProcessDSS = True Then
+					If goGlobals.ChartSpeed = enuChartSpeed.enuAnalyzeEntireChart OrElse goProfile.ProcessDSS = True Then
 						SaveVoteLine(oPeriod.Periodicity, oPeriod.Compression)
 					End If
 				
@@ -202,8 +202,8 @@ Partial Public Class CAnalyze
 			If bUpdatingFL Then SaveAnalysisFields(tSettings)
 			
 			'NEURAL NETWORK TRAINING, PASS 2. If bOptimize is true, previous pass (1). If it is false, this is regular analysis already completed.
-			If tSettings.nPass = enuNeuralNetworkPass.Training Then
-				tSettings.nPass = enuNeuralNetworkPass.Validate
+			If tSettings.nPass = enuNeuralNetworkPass.enuTrain Then
+				tSettings.nPass = enuNeuralNetworkPass.enuCollectDataFinalize
 				' After all periods trained, one more call with periodicity -100 runs the
 				' Validate pass.
 				goVote.Analyze(Nothing, -100, 1, 0, 0, False, tSettings, moSymbol, Nothing, Nothing, Nothing)
@@ -286,7 +286,7 @@ Partial Public Class CAnalyze
 			tSettings.bOptimized = False
 			
 			If bDoSignals Then
-				If tSettings.nPass = enuNeuralNetworkPass.None Then
+				If tSettings.nPass = enuNeuralNetworkPass.enuAnalyze Then
 					goProcess.ProcessMajor = TL("%1: Analyzing %2...", msSymbol, oPeriod.DescriptionTL)
 				Else
 					goProcess.ProcessMajor = TL("%1: Collecting Samples...", msSymbol)
@@ -322,7 +322,7 @@ Partial Public Class CAnalyze
 				RunGroupSignalsPC(oPeriod, oSignals)
 			End If
 			
-			If (goProfile.ProfileMode = enuProfileMode.Live) OrElse (goGlobals.Mode = enuMode.enuModeSimulateLive) Then
+			If (goProfile.ProfileMode = enuProfileMode.enuRT) OrElse (goGlobals.Mode = enuMode.SIMULATION_MODE) Then
 				'THE TEST/CUSTOM CYCLE NEVER COMES TO HERE
 				oDP1.RemoveCalculations(False)
 			End If
@@ -336,7 +336,7 @@ Partial Public Class CAnalyze
 			
 			goProcess.ProcessMajor = TL("%1: ", msSymbol)
 			
-			If tSettings.nPass = enuNeuralNetworkPass.None Then
+			If tSettings.nPass = enuNeuralNetworkPass.enuAnalyze Then
 				
 				oDP2 = oDP1
 				If goGlobals.LabModeBegin Then
@@ -361,7 +361,7 @@ Partial Public Class CAnalyze
 					
 					dSectionStart = Timer
 					
-					If goPatternMgr.PatternsEnabled = True And Not goGlobals.Mode = enuMode.enuModeSimulateNB Then
+					If goPatternMgr.PatternsEnabled = True And Not goGlobals.Mode = enuMode.SIMULATION_MODE Then
 
 						goPatternMgr.AnalyzePatterns(goProfile.Name, oDP1, goIndiLib, oPatternsFinal)
 						
@@ -396,7 +396,7 @@ Partial Public Class CAnalyze
 			matPCS(nPCS).dForwardTestEnd = tSettings.dFTEndDate
 			matPCS(nPCS).dBarDateAnalysisRun = oDP1.Date(oDP1.NumRec - 1)
 			
-			If tSettings.nPass = enuNeuralNetworkPass.None Then
+			If tSettings.nPass = enuNeuralNetworkPass.enuAnalyze Then
 
 				If goGlobals.LabModeBegin Then
 					
@@ -425,7 +425,7 @@ Partial Public Class CAnalyze
 					
 					'PATTERN STRENGTH
 					dSectionStart = Timer
-					If goPatternMgr.PatternsEnabled = True And Not goGlobals.Mode = enuMode.enuModeSimulateNB Then
+					If goPatternMgr.PatternsEnabled = True And Not goGlobals.Mode = enuMode.SIMULATION_MODE Then
 						' The stored pattern info is replaced only when UpdatePatternStrengh
 						' returns True.
 						If UpdatePatternStrengh(oDP1, oPatternsFinal, matPCS(nPCS).oPatternInfo) Then
@@ -443,8 +443,8 @@ Partial Public Class CAnalyze
 				
 				' Margin is computed only for option symbols in option profiles, and only at
 				' the profile's minimum timeframe, so once per symbol.
-				If (goProfile.ProfileType = enuProfileType.OptionTrading) And _
-					(mnSymbolType = enuSymbolType.Option) And _
+				If (goProfile.ProfileType = enuProfileType.enuInvalid) And _
+					(mnSymbolType = enuSymbolType.enuSymbolTypeOption) And _
 					oPeriod.Periodicity = goProfile.MinPeriodicity And _
 					oPeriod.Compression = goProfile.MinCompression Then
 					'we need to calculate margin here so we can show margin on
@@ -596,7 +596,7 @@ Partial Public Class CAnalyze
 		sSymbolEx = oDP.Symbol
 		lpIndicatorCallback.SetSymbol(sSettingsName, "", "", -1)
 		
-		If goGlobals.Mode = enuMode.enuModeCustom Then
+		If goGlobals.Mode = enuMode.AUTO_MODE Then
 			'FINDING THE INDICATOR IN THE CACHE IS EXPENSIVE. TEST SHOWS CYCLE REDUCTION OF FROM 2.21 TO 0.73 MS
 			Dim sKey As String = oDP.Symbol & CInt(oDP.Periodicity).ToString.PadLeft(3, "0"c) & "_" & oDP.Compression.ToString.PadLeft(3, "0"c) & CStr(lpIndicatorCallback.GetHashCode)
 			bFound = moIndicatorColObjects.ContainsKey(sKey)
@@ -640,7 +640,7 @@ Partial Public Class CAnalyze
 		lpIndicatorCallback.Dispose()
 		
 		'Get last Immediate valid date value
-		If goGlobals.Mode = enuMode.enuModeCustom Then
+		If goGlobals.Mode = enuMode.AUTO_MODE Then
 			' Custom mode reads the bar for OT_Now and fails if it lies outside the data.
 			nRecCur = oDP.FindRecordByDate(goGlobals.OT_Now)
 			If nRecCur < 0 Or nRecCur >= oDP.NumRec Then

@@ -99,17 +99,17 @@ Partial Public Class CAnalyze
                 Else
                     Select Case nTimeframe
                     Case 4
-                        oPeriod = New CPeriod(enuPeriodicity.perIntraday, 5)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodMinutes, 5)
                     Case 5
-                        oPeriod = New CPeriod(enuPeriodicity.perIntraday, 15)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodMinutes, 15)
                     Case 6
-                        oPeriod = New CPeriod(enuPeriodicity.perIntraday, 30)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodMinutes, 30)
                     Case 7
-                        oPeriod = New CPeriod(enuPeriodicity.perIntraday, 60)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodMinutes, 60)
                     Case 8
-                        oPeriod = New CPeriod(enuPeriodicity.perDay, 1)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
                     Case 9
-                        oPeriod = New CPeriod(enuPeriodicity.perWeek, 1)
+                        oPeriod = New CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
                     End Select
                 End If
                 nPeriodicity = oPeriod.Periodicity
@@ -119,7 +119,7 @@ Partial Public Class CAnalyze
                 nCompression = oDP.Compression
             End If
     
-            oDP = oDP.GetDPEx(sSymbol, Nothing, Nothing, enuSymbolType.stAllTypes, nPeriodicity, nCompression)
+            oDP = oDP.GetDPEx(sSymbol, Nothing, Nothing, enuSymbolType.enuSymbolTypeInvalid, nPeriodicity, nCompression)
     
         End If
     

@@ -44,7 +44,7 @@ Partial Public Class CAnalyze
 
             If Len(sStrategy) = 0 Then
                 'Equivalent of activate in discovery.  We're making data data window active
-                If goProfile.ProfileMode = enuProfileMode.Discovery And nPeriodicity = enuPeriodicity.Daily Then
+                If goProfile.ProfileMode = enuProfileMode.enuTest And nPeriodicity = enuPeriodicity.enuPeriodDaily Then
                     ' A blank strategy in discovery mode on daily bars refreshes price data before
                     ' the stats are written.
                     moData.UpdateSymbolPriceData(moSymbol)
@@ -202,7 +202,7 @@ Partial Public Class CAnalyze
                 qdSignals.Parameters("parPAT").value = ""
                 qdSignals.Parameters("parPNAME").value = ""
                 qdSignals.Parameters("parSTR").value = 0
-                qdSignals.Parameters("parPD").value = enuPatternDirection.Disabled
+                qdSignals.Parameters("parPD").value = enuPatternDirection.enuNone
 
             Else
                 ' A DSS rank of zero is stored as null, just like a reset.
@@ -373,17 +373,17 @@ Partial Public Class CAnalyze
                 If bInRecordAdd Then Exit Sub
                 bInRecordAdd = True
                 Try
-                    RunAnalysis(False, False, enuNeuralNetworkPass.None, True)
+                    RunAnalysis(False, False, enuNeuralNetworkPass.enuAnalyze, True)
                 Finally
                     bInRecordAdd = False
                 End Try
             Case enuDataChangedType.RecordAddComplete
-                RunAnalysis(False, False, enuNeuralNetworkPass.None, True)
+                RunAnalysis(False, False, enuNeuralNetworkPass.enuAnalyze, True)
             Case enuDataChangedType.NewRecord
                 Initialize()
                 ' In backtest mode the updated-backtest date returns to the same default
                 ' Initialize uses for a missing or future date before NeedToTest runs.
-                If goProfile.ProfileMode = enuProfileMode.BackTest Then
+                If goProfile.ProfileMode = enuProfileMode.enuTest Then
                     mdUpdatedBackTest = #1/1/1998#
                     NeedToTest()
                 End If
@@ -405,8 +405,8 @@ Partial Public Class CAnalyze
                 If oItem IsNot Nothing Then
                     ' Every listener gets both the normal and the DSS free-storage notice, and
                     ' only before the cache is emptied.
-                    Call oItem.NotifyChange(Me, IOTAnalyzeNotify.enuAnalysisChangedType.FreeStorage, enuPeriodicity.Null, 0S)
-                    Call oItem.NotifyChangeDSS(Me, IOTAnalyzeNotify.enuAnalysisChangedType.FreeStorage, enuPeriodicity.Null, 0S)
+                    Call oItem.NotifyChange(Me, IOTAnalyzeNotify.enuAnalysisChangedType.enuAnalysis_SeizePtrUsage, enuPeriodicity.enuPeriodInvalid, 0S)
+                    Call oItem.NotifyChangeDSS(Me, IOTAnalyzeNotify.enuAnalysisChangedType.enuAnalysis_SeizePtrUsage, enuPeriodicity.enuPeriodInvalid, 0S)
                 End If
             Next
         End SyncLock
@@ -492,10 +492,10 @@ Partial Public Class CAnalyze
                         nBasicCompression = oPeriod.BaseCompression
                         ' A non-time-based period with no base periodicity is measured on 1-minute
                         ' bars.
-                        If nBasicPeriodicity = enuPeriodicity.Null Then nBasicPeriodicity = enuPeriodicity.Minute : nBasicCompression = 1
+                        If nBasicPeriodicity = enuPeriodicity.enuPeriodInvalid Then nBasicPeriodicity = enuPeriodicity.enuPeriodMinutes : nBasicCompression = 1
                     End If
 
-                    If nBasicPeriodicity = enuPeriodicity.Null Then nBasicPeriodicity = enuPeriodicity.Minute : nBasicCompression = 1
+                    If nBasicPeriodicity = enuPeriodicity.enuPeriodInvalid Then nBasicPeriodicity = enuPeriodicity.enuPeriodMinutes : nBasicCompression = 1
                     ' Ties on periodicity keep the smaller or equal compression. Minute 5 followed
                     ' by Minute 1 leaves Minute 1 as the minimum.
                     If nBasicPeriodicity < mnMinPeriodicity Or _

@@ -143,16 +143,16 @@ Partial Public Class CAnalyze
 
                         ' Symbols with UI references go to the highest test priority, all others
                         ' to the lowest. IIf returns Object, hence the CType.
-                        Dim eTestPriority As ZenveLor.enuSymbolTestPriority = CType(IIf(oRTData.HasUIReferences(), enuSymbolTestPriority.mcTESTPRIORITYHIGHEST, enuSymbolTestPriority.mcTESTPRIORITYLOWEST), enuSymbolTestPriority)
+                        Dim eTestPriority As ZenveLor.enuSymbolTestPriority = CType(IIf(oRTData.HasUIReferences(), enuSymbolTestPriority.enuPriorityChart, enuSymbolTestPriority.enuPriorityBulk), enuSymbolTestPriority)
 
                         ' Every request adds the symbol at the head of the line; the pattern,
                         ' setup and strategy flags are added on top.
-                        eSymbolCmd = enuSymbolCommand.mcAddToProcess Or enuSymbolCommand.mcHeadOfLine
-                        If bHasPatterns Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.mcTryPatterns
-                        If goGlobals.SetupColumnPresent Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.mcSetupColumn
-                        If bHasSignals Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.mcTryStrategies
+                        eSymbolCmd = enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolAnalyze
+                        If bHasPatterns Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.enuSymbolRunPatterns
+                        If goGlobals.SetupColumnPresent Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.enuSymbolCalculateEasyColumns
+                        If bHasSignals Then eSymbolCmd = eSymbolCmd Or enuSymbolCommand.enuSymbolRunStrategies
 
-                        goOTProcessCallback.CmdRequestAddSymbolToAnalyzeEx("", oRTData.Group, oRTData.Symbol, oRTData.Country, oRTData.Exchange, oRTData.SymbolType, nPeriodicity, nExternalCompression, eSymbolCmd, eTestPriority, enuProcessRequire.pxRequireTimeConsumingSignals, enuNeuralNetworkPass.mcPass0And2Only)
+                        goOTProcessCallback.CmdRequestAddSymbolToAnalyzeEx("", oRTData.Group, oRTData.Symbol, oRTData.Country, oRTData.Exchange, oRTData.SymbolType, nPeriodicity, nExternalCompression, eSymbolCmd, eTestPriority, enuProcessRequire.NotInAnalysisEvent, enuNeuralNetworkPass.enuCollectDataInitialize)
 
                     End If
                 End If
@@ -486,7 +486,7 @@ Partial Public Class CAnalyze
 
         For nI = 0 To matPCS.Length - 1
             Dim Period As enuPeriodicity = matPCS(nI).nPeriodicity
-            If Period <> enuPeriodicity.mcPeriodicityOTF AndAlso Period <> enuPeriodicity.pUNDEFINED Then
+            If Period <> enuPeriodicity.enuPeriodAll AndAlso Period <> enuPeriodicity.enuPeriodInvalid Then
                 'Loop through the MT signal sendings
                 Dim compression As Short = matPCS(nI).nCompression
 

@@ -107,7 +107,7 @@ Partial Public Class CAnalyze
                             ' Margin and typical price are written only for forex cash symbols and
                             ' only on the smallest timeframe, so the Commodities row is updated
                             ' once per pass rather than once per timeframe.
-                            If mnSymbolType = enuSymbolType.otForexCash And .Periodicity = nMinPeriodicity And .Compression = nMinCompression Then
+                            If mnSymbolType = enuSymbolType.enuSymbolTypeForex And .Periodicity = nMinPeriodicity And .Compression = nMinCompression Then
                                 If .ProfitData.IsMarginValid = False Then
                                     .ProfitData.Calculate(.NumRec - 1, .Close(.NumRec - 1), .NumRec - 1, .Close(.NumRec - 1))
                                 End If
@@ -185,8 +185,8 @@ Partial Public Class CAnalyze
                         matPCS(lPC).dDateBTEnd = tSettings.dBTEndDate
                         ' With no base periodicity given, the backtest length is counted in
                         ' 1-minute bars.
-                        If nBasePeriodicity = enuPeriodicity.otNone Then
-                            nBasePeriodicity = enuPeriodicity.otMinuteData
+                        If nBasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                            nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
                             nBaseCompression = 1
                         End If
                         Dim oTP As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(nBasePeriodicity, nBaseCompression)
@@ -246,13 +246,13 @@ Partial Public Class CAnalyze
 
             dToday = .Date(.NumRec - 1)
             Select Case .Periodicity
-                Case enuPeriodicity.otMinuteData
+                Case enuPeriodicity.enuPeriodMinutes
                     ' Minute data is recent within 100 bars of now, while hourly and daily data
                     ' are recent within 5 bars. Any other periodicity always counts as recent.
                     Return dToday > oDP.TradePeriodPC.DateBarsAfter(Now, -100)
-                Case enuPeriodicity.otHourlyData
+                Case enuPeriodicity.enuPeriodHours
                     Return dToday > oDP.TradePeriodPC.DateBarsAfter(Now, -5)
-                Case enuPeriodicity.otDailyData
+                Case enuPeriodicity.enuPeriodDaily
                     Return dToday > oDP.TradePeriodPC.DateBarsAfter(Now, -5)
                 Case Else
                     Return True

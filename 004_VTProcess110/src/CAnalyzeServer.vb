@@ -404,7 +404,7 @@ Partial Public Class CAnalyzeServer
             Dim oAnalyze As CAnalyze
 
             For Each oAnalyze In mcolAnalysis.Values
-                oAnalyze.RunAnalysis(False, False, enuNeuralNetworkPass.enuNone, True)
+                oAnalyze.RunAnalysis(False, False, enuNeuralNetworkPass.enuAnalyze, True)
             Next oAnalyze
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -421,7 +421,7 @@ Partial Public Class CAnalyzeServer
             For Each oAnalyze In mcolAnalysis.Values
                 nCurrentSignal = oAnalyze.CurrentSignal(goGlobals.MainPeriodicity, goGlobals.MainCompression)
                 nAnalysisPriority = goOTProcessCallback.DetermineAnalysisPriority(oAnalyze)
-                goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", oAnalyze.Symbol, oAnalyze.Country, oAnalyze.Exchange, oAnalyze.SymbolType, nAnalysisCommand, enuSymbolTestPriority.enuByPriority, enuProcessRequire.enuAnalysis, enuNeuralNetworkPass.enuNone)
+                goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", oAnalyze.Symbol, oAnalyze.Country, oAnalyze.Exchange, oAnalyze.SymbolType, nAnalysisCommand, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.NotInAnalysisEvent, enuNeuralNetworkPass.enuAnalyze)
             Next oAnalyze
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)

@@ -75,7 +75,7 @@ Public Class CDPMgr
     End Function
 
     Private Function IOTDPMgr_GetTradePeriod(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As ZenveLor.INSTradePeriodPC Implements ZenveLor.IOTDPMgr.GetTradePeriod
-        Return goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, ZenveLor.enuNSTimeZone.eZone_Default, Nothing)
+        Return goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, ZenveLor.enuNSTimeZone.enuTZInvalid, Nothing)
     End Function
 
     Private Function IOTDPMgr_CreateDP(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal oPeriod As ZenveLor.IPeriod) As ZenveLor.IOTDP Implements ZenveLor.IOTDPMgr.CreateDP
@@ -90,10 +90,10 @@ Public Class CDPMgr
         Try
             ' Only forex, future and the two mat types get a tick size. For other types dTickSize
             ' stays 0 when it is passed to the DP.
-            If nSymbolType = ZenveLor.enuSymbolType.eForex Or _
-               nSymbolType = ZenveLor.enuSymbolType.eFuture Or _
-               nSymbolType = ZenveLor.enuSymbolType.eMatGroup Or _
-               nSymbolType = ZenveLor.enuSymbolType.eMatSymbol Then
+            If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex Or _
+               nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Or _
+               nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeGroup Or _
+               nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeComposite Then
                 oSymbol = New CSymbol
                 oSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType, "IOTDPMgr_CreateDP")
                 dTickSize = oSymbol.TickSize
@@ -101,8 +101,8 @@ Public Class CDPMgr
 
             ' COT and seasonality data are looked up by commodity only for forex and futures. This
             ' relies on the block above having set oSymbol for these two types.
-            If nSymbolType = ZenveLor.enuSymbolType.eForex Or _
-               nSymbolType = ZenveLor.enuSymbolType.eFuture Then
+            If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex Or _
+               nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
                 oCOT = goCOTData(oSymbol.Commodity, True)
                 oSeas = goSeasonality(oSymbol.Commodity, True)
             Else
@@ -118,7 +118,7 @@ Public Class CDPMgr
         oDPConcrete = New VTVotingEngine110.CDP()
         ' The trade period is keyed on the period's base periodicity and base compression, in the
         ' default time zone.
-        oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, oPeriod.BasePeriodicity, oPeriod.BaseCompression, ZenveLor.enuNSTimeZone.eZone_Default, Nothing)
+        oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, oPeriod.BasePeriodicity, oPeriod.BaseCompression, ZenveLor.enuNSTimeZone.enuTZInvalid, Nothing)
         oDPConcrete.Initialize(sSymbol, sCountry, sExchange, nSymbolType, dTickSize, oPeriod, oTradePeriod, Me, oCOT, oSeas)
 
         oDP = oDPConcrete
@@ -190,7 +190,7 @@ Public Class CDPMgr
                 If StrComp(tSymbols(i).sSymbol, sSymbol, CompareMethod.Text) = 0 And _
                     (StrComp(tSymbols(i).sCountry, sCountry, CompareMethod.Text) = 0 Or Len(sCountry) = 0) And _
                     (StrComp(tSymbols(i).sExchange, sExchange, CompareMethod.Text) = 0 Or Len(sExchange) = 0) And _
-                    (tSymbols(i).nSymbolType = nSymbolType Or nSymbolType = ZenveLor.enuSymbolType.eNone) Then
+                    (tSymbols(i).nSymbolType = nSymbolType Or nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeInvalid) Then
                     bInList = True
                     Exit Try
                 End If

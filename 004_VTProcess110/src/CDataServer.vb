@@ -447,7 +447,7 @@ Partial Public Class CDataServer
         Get
             Dim sProcess As String = String.Empty
             Try
-                Return mnLoginStatus = enuErrorCode.Success
+                Return mnLoginStatus = enuErrorCode.enuSuccess
             Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sProcess)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcess, False)
             End Try
@@ -476,7 +476,7 @@ Partial Public Class CDataServer
             Dim sProcess As String = String.Empty
             Try
                 Dim bConnected As Boolean = moRTProvider.Connected(nType)
-                If nType = enuService.All Then
+                If nType = enuService.enuServiceAll Then
                     bConnected = bConnected And mbRequestsAllowed
                 End If
                 Return bConnected
@@ -538,7 +538,7 @@ Partial Public Class CDataServer
                 If mcolRTData.ContainsKey(sKey) Then
                     oData = mcolRTData(sKey)
                     ' Index and group symbols do not hold up the answer while they load.
-                    If oData.SymbolType <> enuSymbolType.Index AndAlso oData.SymbolType <> enuSymbolType.Group AndAlso Not oData.DataLoadDonePC(nPeriodicity, nCompression) Then
+                    If oData.SymbolType <> enuSymbolType.enuSymbolTypeIndex AndAlso oData.SymbolType <> enuSymbolType.enuSymbolTypeGroup AndAlso Not oData.DataLoadDonePC(nPeriodicity, nCompression) Then
                         Return #1/1/1900#
                     End If
                     oDP = oData.DPObject(nPeriodicity, nCompression)
@@ -669,7 +669,7 @@ Partial Public Class CDataServer
         Dim sProcess As String = String.Empty
         Try
             Dim aoData() As CRTData
-            Dim nPriority As enuSymbolTestPriority = enuSymbolTestPriority.Low
+            Dim nPriority As enuSymbolTestPriority = enuSymbolTestPriority.enuPriorityBulk
             ReDim aoData(mcolRTData.Count - 1)
             mcolRTData.Values.CopyTo(aoData, 0)
             SetProfileSpecificSettings()
@@ -677,12 +677,12 @@ Partial Public Class CDataServer
                 goWorld.ResetDataLoadStatistics(CType(-100, enuPeriodicity), -1)
                 ' While connected, only objects with UI references get High priority. While
                 ' disconnected, every object does.
-                If RTConnected(enuService.All) Then
-                    nPriority = CType(IIf(oData.HasUIReferences(), enuSymbolTestPriority.High, enuSymbolTestPriority.Low), enuSymbolTestPriority)
+                If RTConnected(enuService.enuServiceAll) Then
+                    nPriority = CType(IIf(oData.HasUIReferences(), enuSymbolTestPriority.enuPriorityChart, enuSymbolTestPriority.enuPriorityBulk), enuSymbolTestPriority)
                 Else
-                    nPriority = enuSymbolTestPriority.High
+                    nPriority = enuSymbolTestPriority.enuPriorityChart
                 End If
-                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.ReloadData, oData, CType(-100, enuPeriodicity), -1, Date.MinValue, Date.MinValue, -1, nPriority, enuProcessRequire.RequireReload, bDelete, bDownload)
+                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuSymbolReloadData, oData, CType(-100, enuPeriodicity), -1, Date.MinValue, Date.MinValue, -1, nPriority, enuProcessRequire.NotInDataEvent, bDelete, bDownload)
                 If goGlobals.gbExit Then Return bReloaded
                 bReloaded = True
             Next
@@ -724,7 +724,7 @@ Partial Public Class CDataServer
         Try
             Dim oLoadSave As INSLoadSave = goOTProcessCallback.GetLoadSave("Dalriza", "")
             If oLoadSave IsNot Nothing Then
-                oLoadSave.DeleteAllData(enuProfileMode.Profile_Save)
+                oLoadSave.DeleteAllData(enuProfileMode.enuRT)
             End If
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sProcess)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcess, False)
@@ -813,7 +813,7 @@ Partial Public Class CDataServer
                 StopRTProcessing()
             End If
             mbRequestsAllowed = False
-            mnLoginStatus = enuErrorCode.NotInitialized
+            mnLoginStatus = enuErrorCode.enuErrorNotInitialized
             mbConnected = False
             moRTProvider.Terminate()
             ' Fresh lists drop every handle mapping, so late events for old handles find no object
@@ -863,7 +863,7 @@ Partial Public Class CDataServer
                 moUI.Log(sError)
             End If
             If bFailed Then
-                mnLoginStatus = enuErrorCode.InvalidRTObject
+                mnLoginStatus = enuErrorCode.enuErrorInvalidProgID
                 ' The literal is passed ByRef, so the count change in InitializeRealtime_Failure
                 ' is discarded. InvalidRTObject is a settings error, so the user is prompted.
                 bResult = InitializeRealtime_Failure(1)
@@ -886,13 +886,13 @@ Partial Public Class CDataServer
     ''' </summary>
     Private Function InitializeRealTime_Login(sHostName As String, sUserName As String, sPassword As String, nTimeout As Short) As Boolean
         Dim dStart As Double = Timer
-        mnLoginStatus = enuErrorCode.NotInitialized
+        mnLoginStatus = enuErrorCode.enuErrorNotInitialized
         msUserId = sUserName
         mnTimeout = nTimeout
         mbConnected = False
         Dim bRetry As Boolean = False
         goProcess.ProcessIsDone = False
-        goMouse.Pointer = enuMousePointers.Hourglass
+        goMouse.Pointer = enuMousePointers.enuHourGlass
         goProcess.ProcessMajor = "Real time data server (" & moRTProvider.VendorName & CStr(IIf(mnLoginRetries > 0, ")(" & Format(mnLoginRetries) & ")", ")"))
         moRTProvider.Initialize(sHostName, sUserName, sPassword, nTimeout)
         Do While Not mbConnected
@@ -901,15 +901,15 @@ Partial Public Class CDataServer
             ' The cancel flag is consumed here so it does not affect later processes.
             If goProcess.ProcessIsCanceled Or goGlobals.gbExit Then
                 goProcess.ProcessIsCanceled = False
-                mnLoginStatus = enuErrorCode.LoginCancelled
+                mnLoginStatus = enuErrorCode.enuErrorLoginCancelledByUser
                 Exit Do
             End If
-            If mnLoginStatus <> enuErrorCode.NotInitialized And mnLoginStatus <> enuErrorCode.Success Then
+            If mnLoginStatus <> enuErrorCode.enuErrorNotInitialized And mnLoginStatus <> enuErrorCode.enuSuccess Then
                 Exit Do
             End If
             If Not mbConnected And Timer - dStart > nTimeout Then
                 moUI.Log("RTDatafeed: Connect timeout: LoginStatus=" & CStr(mnLoginStatus))
-                mnLoginStatus = enuErrorCode.Timeout
+                mnLoginStatus = enuErrorCode.enuErrorConnectTimeout
                 Exit Do
             End If
         Loop
@@ -920,14 +920,14 @@ Partial Public Class CDataServer
         goMouse.Done()
         ' Success or cancel resets the retry count. Anything else goes to
         ' InitializeRealtime_Failure, whose answer is returned.
-        If mnLoginStatus = enuErrorCode.Success Or mnLoginStatus = enuErrorCode.LoginCancelled Then
+        If mnLoginStatus = enuErrorCode.enuSuccess Or mnLoginStatus = enuErrorCode.enuErrorLoginCancelledByUser Then
             mnLoginRetries = 0
         Else
             bRetry = InitializeRealtime_Failure(mnLoginRetries)
         End If
         ' A failed login closes the connection unless the application is exiting. A successful one
         ' is reported through RecordLogin.
-        If mnLoginStatus <> enuErrorCode.Success Then
+        If mnLoginStatus <> enuErrorCode.enuSuccess Then
             If Not goGlobals.gbExit Then
                 CloseConnection()
             End If
@@ -947,15 +947,15 @@ Partial Public Class CDataServer
         Dim bRetry As Boolean
         Dim sMsg As String
         Select Case mnLoginStatus
-            Case enuErrorCode.InvalidUsername
+            Case enuErrorCode.enuErrorWrongUserName
                 sMsg = "Invalid username for your RT data feed."
-            Case enuErrorCode.InvalidPassword
+            Case enuErrorCode.enuErrorWrongPassword
                 sMsg = "Invalid password for your RT data feed."
-            Case enuErrorCode.InvalidUsernameOrPassword
+            Case enuErrorCode.enuErrorWrongUserNamePassword
                 sMsg = "Invalid username and/or password for your RT data feed."
-            Case enuErrorCode.InvalidRTObject
+            Case enuErrorCode.enuErrorInvalidProgID
                 sMsg = "An invalid data provider has been specified."
-            Case enuErrorCode.NotAuthorizedForProduct
+            Case enuErrorCode.enuErrorBadProductId
                 sMsg = "Your are not authorized to use this account with this product."
             Case Else
                 sMsg = "Login failed: '" & RTStatusString(mnLoginStatus) & "'."
@@ -970,7 +970,7 @@ Partial Public Class CDataServer
             ' A retryable error gets one silent retry: nCount goes from 0 to 1, and True is
             ' returned unless canceled. The next failure, or any non-retryable one, prompts the
             ' user and resets nCount to 0.
-            bNonRetryable = (mnLoginStatus = enuErrorCode.LoggedInElsewhere Or mnLoginStatus = enuErrorCode.APINotInstalled Or mnLoginStatus = enuErrorCode.APICorrupted Or mnLoginStatus = enuErrorCode.APIWrongVersion Or mnLoginStatus = enuErrorCode.NotEntitled Or mnLoginStatus = enuErrorCode.NotSupported Or mnLoginStatus = enuErrorCode.PasswordExpired Or mnLoginStatus = enuErrorCode.TooManyConnections Or mnLoginStatus = enuErrorCode.NotAuthorizedForProduct Or mnLoginStatus = enuErrorCode.ServerClosed)
+            bNonRetryable = (mnLoginStatus = enuErrorCode.enuErrorAccountViolation Or mnLoginStatus = enuErrorCode.enuErrorAPINotInstalled Or mnLoginStatus = enuErrorCode.enuErrorAPIInstallationCorrupted Or mnLoginStatus = enuErrorCode.enuErrorAPIIncorrectVersion Or mnLoginStatus = enuErrorCode.enuErrorNotEntitled Or mnLoginStatus = enuErrorCode.enuErrorNotSupported Or mnLoginStatus = enuErrorCode.enuErrorPasswordExpired Or mnLoginStatus = enuErrorCode.enuErrorTooManyConnections Or mnLoginStatus = enuErrorCode.enuErrorBadProductId Or mnLoginStatus = enuErrorCode.enuErrorServerClosed)
             If Not bNonRetryable And nCount < 1 Then
                 nCount += 1
                 bRetry = Not goProcess.ProcessIsCanceled
@@ -993,129 +993,129 @@ Partial Public Class CDataServer
     Private Function RTStatusString(nStatus As enuErrorCode) As String
         Dim sStatus As String
         Select Case nStatus
-            Case enuErrorCode.Success
+            Case enuErrorCode.enuSuccess
                 sStatus = "Success"
-            Case enuErrorCode.ServerOverloaded
+            Case enuErrorCode.enuErrorServerBusy
                 sStatus = "Request refused. The data server is overloaded"
-            Case enuErrorCode.TooManyConnections
+            Case enuErrorCode.enuErrorTooManyConnections
                 sStatus = "Request refused. Quote server has too many open connections for this account"
-            Case enuErrorCode.AlreadyConnected
+            Case enuErrorCode.enuErrorAlreadyConnected
                 sStatus = "Client is already connected"
-            Case enuErrorCode.InvalidUsername
+            Case enuErrorCode.enuErrorWrongUserName
                 sStatus = "Invalid username"
-            Case enuErrorCode.InvalidPassword
+            Case enuErrorCode.enuErrorWrongPassword
                 sStatus = "Invalid password"
-            Case enuErrorCode.InvalidUsernameOrPassword
+            Case enuErrorCode.enuErrorWrongUserNamePassword
                 sStatus = "Invalid username or password"
-            Case enuErrorCode.ClosedByAdministrator
+            Case enuErrorCode.enuErrorClosedByAdmin
                 sStatus = "Connection was closed by administrator"
-            Case enuErrorCode.ServerNotAvailable
+            Case enuErrorCode.enuErrorServerNotAvailable
                 sStatus = "Server is not available"
-            Case enuErrorCode.NotEntitled
+            Case enuErrorCode.enuErrorNotEntitled
                 sStatus = "Not entitled for a service or symbol type"
-            Case enuErrorCode.AddressChange
+            Case enuErrorCode.enuErrorAddressChange
                 sStatus = "Address change disconnect"
-            Case enuErrorCode.NotAuthorizedMarketHours
+            Case enuErrorCode.enuErrorNotEndOfDay
                 sStatus = "Not authorized for usage during market hours. Try again after market hours"
-            Case enuErrorCode.NotConnected
+            Case enuErrorCode.enuErrorNotConnected
                 sStatus = "Client is not connected"
-            Case enuErrorCode.MemoryAllocationError
+            Case enuErrorCode.enuErrorMemoryAlloc
                 sStatus = "Memory allocation error"
-            Case enuErrorCode.NotSupported
+            Case enuErrorCode.enuErrorNotSupported
                 sStatus = "Function not supported"
-            Case enuErrorCode.NotInitialized
+            Case enuErrorCode.enuErrorNotInitialized
                 sStatus = "Not initialized"
-            Case enuErrorCode.InvalidParameter
+            Case enuErrorCode.enuErrorInvalidParam
                 sStatus = "Invalid parameter passed in"
-            Case enuErrorCode.InvalidHost
+            Case enuErrorCode.enuErrorInvalidHostAddress
                 sStatus = "Invalid host name or IP Address"
-            Case enuErrorCode.ConnectionRefused
+            Case enuErrorCode.enuErrorConnRefused
                 sStatus = "Connection refused or server not listening"
-            Case enuErrorCode.SocketError
+            Case enuErrorCode.enuErrorWinsock
                 sStatus = "Socket communication error"
-            Case enuErrorCode.ProxyError
+            Case enuErrorCode.enuErrorProxy
                 sStatus = "Proxy server error"
-            Case enuErrorCode.ServerClosed
+            Case enuErrorCode.enuErrorServerClosed
                 sStatus = "Server closed"
-            Case enuErrorCode.SymbolLimitExceeded
+            Case enuErrorCode.enuErrorTooManySymbols
                 sStatus = "Symbol limit has been exceeded for the service"
-            Case enuErrorCode.InvalidSymbol
+            Case enuErrorCode.enuErrorInvalidSymbol
                 sStatus = "Invalid symbol (not recognized by the data feed)"
-            Case enuErrorCode.LoginCancelled
+            Case enuErrorCode.enuErrorLoginCancelledByUser
                 sStatus = "Login cancelled by user"
-            Case enuErrorCode.InvalidRTObject
+            Case enuErrorCode.enuErrorInvalidProgID
                 sStatus = "Could not create the RealTime-datafeed object"
-            Case enuErrorCode.Timeout
+            Case enuErrorCode.enuErrorConnectTimeout
                 sStatus = "Connection or login timed out"
-            Case enuErrorCode.UnknownError
+            Case enuErrorCode.enuErrorUnknown
                 sStatus = "Unknown error"
-            Case enuErrorCode.LoggedInElsewhere
+            Case enuErrorCode.enuErrorAccountViolation
                 sStatus = "You have logged in from another location"
-            Case enuErrorCode.BadResponse
+            Case enuErrorCode.enuErrorBadResponse
                 sStatus = "Bad/wrong response received from the server"
-            Case enuErrorCode.BadData
+            Case enuErrorCode.enuErrorBadData
                 sStatus = "Bad data received from the server"
-            Case enuErrorCode.UnknownFatalError
+            Case enuErrorCode.enuErrorFatal
                 sStatus = "Unknown fatal error occurred"
-            Case enuErrorCode.PasswordLocked
+            Case enuErrorCode.enuErrorPasswordLockedTooManyLoginFailures
                 sStatus = "Password locked, too many login failures"
-            Case enuErrorCode.PasswordExpired
+            Case enuErrorCode.enuErrorPasswordExpired
                 sStatus = "Password expired"
-            Case enuErrorCode.AccessDenied
+            Case enuErrorCode.enuErrorAccessDenied
                 sStatus = "Access denied"
-            Case enuErrorCode.APINotInstalled
+            Case enuErrorCode.enuErrorAPINotInstalled
                 sStatus = "Required data provider API is not installed"
-            Case enuErrorCode.APICorrupted
+            Case enuErrorCode.enuErrorAPIInstallationCorrupted
                 sStatus = "Data provider API installation is corrupted"
-            Case enuErrorCode.APIWrongVersion
+            Case enuErrorCode.enuErrorAPIIncorrectVersion
                 sStatus = "Installed Data provider API has an incorrect version"
-            Case enuErrorCode.APIInstallFailed
+            Case enuErrorCode.enuErrorAPIInstallationEnforced
                 sStatus = "Failed to install the data provider API"
-            Case enuErrorCode.NotAuthorizedForProduct
+            Case enuErrorCode.enuErrorBadProductId
                 sStatus = "Your are not authorized to use this account with this product."
-            Case enuErrorCode.StreamingDisconnected
+            Case enuErrorCode.enuErrorDisconnectedFromStreamingServer
                 sStatus = "Disconnected from streaming server."
-            Case enuErrorCode.HistoryDisconnected
+            Case enuErrorCode.enuErrorDisconnectedFromHistoryServer
                 sStatus = "Disconnected from history server."
-            Case enuErrorCode.StreamingConnectionError
+            Case enuErrorCode.enuErrorStreamingServerConnection
                 sStatus = "Streaming server connection error."
-            Case enuErrorCode.HistoryConnectionError
+            Case enuErrorCode.enuErrorHistoryServerConnection
                 sStatus = "History server connection error."
-            Case enuErrorCode.StreamingCRCError
+            Case enuErrorCode.enuErrorStreamingServerCRC
                 sStatus = "Streaming server CRC error."
-            Case enuErrorCode.HistoryCRCError
+            Case enuErrorCode.enuErrorHistoryServerCRC
                 sStatus = "History server CRC error."
-            Case enuErrorCode.StreamingDropPacket
+            Case enuErrorCode.enuErrorStreamingServerDropPacket
                 sStatus = "Streaming server drop pachet error."
-            Case enuErrorCode.HistoryDropPacket
+            Case enuErrorCode.enuErrorHistoryServerDropPacket
                 sStatus = "History server drop pachet error."
-            Case enuErrorCode.StreamingDataLenError
+            Case enuErrorCode.enuErrorStreamingServerDataLen
                 sStatus = "Streaming server data len error."
-            Case enuErrorCode.HistoryDataLenError
+            Case enuErrorCode.enuErrorHistoryServerDataLen
                 sStatus = "History server data len error."
-            Case enuErrorCode.StreamingDropRequestOut
+            Case enuErrorCode.enuErrorStreamingServerDropRequestOut
                 sStatus = "Streaming server drop request out error."
-            Case enuErrorCode.HistoryDropRequestOut
+            Case enuErrorCode.enuErrorHistoryServerDropRequestOut
                 sStatus = "History server drop request out error."
-            Case enuErrorCode.StreamingDropRequestIn
+            Case enuErrorCode.enuErrorStreamingServerDropRequestIn
                 sStatus = "Streaming server drop request in error."
-            Case enuErrorCode.HistoryDropRequestIn
+            Case enuErrorCode.enuErrorHistoryServerDropRequestIn
                 sStatus = "History server drop request in error."
-            Case enuErrorCode.StreamingRetrying
+            Case enuErrorCode.enuErrorStreamingServerSlaveRetryConnection
                 sStatus = "Streaming server is retrying connection."
-            Case enuErrorCode.HistoryRetrying
+            Case enuErrorCode.enuErrorHistoryServerSlaveRetryConnection
                 sStatus = "History server is retrying connection."
-            Case enuErrorCode.StreamingServerFull
+            Case enuErrorCode.enuErrorStreamingServerServerFull
                 sStatus = "Streaming server full."
-            Case enuErrorCode.HistoryServerFull
+            Case enuErrorCode.enuErrorHistoryServerServerFull
                 sStatus = "History server full."
-            Case enuErrorCode.StreamingStackFull
+            Case enuErrorCode.enuErrorStreamingServerStackFull
                 sStatus = "Streaming server stack full."
-            Case enuErrorCode.HistoryStackFull
+            Case enuErrorCode.enuErrorHistoryServerStackFull
                 sStatus = "History server stack full."
-            Case enuErrorCode.StreamingUnknownError
+            Case enuErrorCode.enuErrorStreamingServerUnknown
                 sStatus = "Streaming server unknown error."
-            Case enuErrorCode.HistoryUnknownError
+            Case enuErrorCode.enuErrorHistoryServerUnknown
                 sStatus = "History server unknown error."
             Case Else
                 sStatus = "Unknown error-status: " & Format(nStatus)
@@ -1179,7 +1179,7 @@ Partial Public Class CDataServer
 
     Private ReadOnly Property Connected() As Boolean Implements IDataServer.Connected
         Get
-            Return RTConnected(enuService.All)
+            Return RTConnected(enuService.enuServiceAll)
         End Get
     End Property
 
@@ -1291,14 +1291,14 @@ Partial Public Class CDataServer
             mcolRTData.Add(sKey, oData)
             oData.AddReference(oNotify, oNotifyTicks)
             ' Groups get members only when the group manager knows the name.
-            If nSymbolType = enuSymbolType.Group AndAlso goGroupsManager.GroupExists(sSymbol) Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeGroup AndAlso goGroupsManager.GroupExists(sSymbol) Then
                 oGroup = goGroupsManager.Groups(sSymbol)
                 nCount = oGroup.GetSymbols(aoSymbols)
                 For i = 0 To nCount - 1
                     oData.AddSymbolToGroup(aoSymbols(i).Symbol, aoSymbols(i).Country, aoSymbols(i).Exchange, aoSymbols(i).SymbolType)
                 Next
             End If
-            If nSymbolType = enuSymbolType.Ratio OrElse nSymbolType = enuSymbolType.Spread Then
+            If nSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse nSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                 GetSpreadInfo(sSymbol, oData, nSymbolType)
             End If
             ' OpenHandle skips groups and pair-trader objects, so those never get a feed handle of
@@ -1374,7 +1374,7 @@ Partial Public Class CDataServer
     ''' profile database, return at once. Only the first row with CreatedBy = 1 is used.
     ''' </summary>
     Private Sub GetSpreadInfo(sSymbol As String, oData As CRTData, nType As enuSymbolType)
-        If nType <> enuSymbolType.Ratio AndAlso nType <> enuSymbolType.Spread Then
+        If nType <> enuSymbolType.enuSymbolTypeStockSpread AndAlso nType <> enuSymbolType.enuSymbolTypeStockSpread Then
             Return
         End If
         Dim fWeight1 As Single
@@ -1471,8 +1471,8 @@ Partial Public Class CDataServer
                 ' DownloadFLSymbolsOnly is set. Groups are skipped.
                 If Not goGlobals.GeometryServer And oData.DataSource = "Dalriza" Then
                     OpenHandle(oData, sSymbol, sCountry, sExchange, nSymbolType, "CDataServer.GetReferenceVTEx")
-                ElseIf goGlobals.DownloadFLSymbolsOnly AndAlso oData.SymbolType <> enuSymbolType.Group Then
-                    goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.DownloadData, oData, CType(-100, enuPeriodicity), -1, Date.MinValue, Date.MinValue, -1, enuSymbolTestPriority.High, enuProcessRequire.RequireDownload, False, True)
+                ElseIf goGlobals.DownloadFLSymbolsOnly AndAlso oData.SymbolType <> enuSymbolType.enuSymbolTypeGroup Then
+                    goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuDownloadDataForSymbol, oData, CType(-100, enuPeriodicity), -1, Date.MinValue, Date.MinValue, -1, enuSymbolTestPriority.enuPriorityChart, enuProcessRequire.NotInDataEvent, False, True)
                 End If
             End If
             ' On a geometry server the object is enabled only when a handle or data was asked for.
@@ -1568,7 +1568,7 @@ Partial Public Class CDataServer
                 mdLastTimeoutCheck = Timer
                 ' Skipped while logged out, disconnected, with nothing pending, or with 1000 or
                 ' more events queued in the provider.
-                If RTInitialized AndAlso RTConnected(enuService.All) AndAlso mcolTimeout.Count > 0 AndAlso moRTProvider.NumEvents < 1000 Then
+                If RTInitialized AndAlso RTConnected(enuService.enuServiceAll) AndAlso mcolTimeout.Count > 0 AndAlso moRTProvider.NumEvents < 1000 Then
                     ' The list is swapped before the loop, so AddTimeOut writes to the new list.
                     ' Objects that still time out are kept; the rest drop out.
                     colTimeout = mcolTimeout
@@ -1578,7 +1578,7 @@ Partial Public Class CDataServer
                             AddTimeOut(oData)
                         End If
                     Next
-                    If colTimeout.Count > 0 And Not goProfile Is Nothing AndAlso goProfile.ProfileMode = enuProfileMode.Profile_Save Then
+                    If colTimeout.Count > 0 And Not goProfile Is Nothing AndAlso goProfile.ProfileMode = enuProfileMode.enuRT Then
                         goProcess.ProcessMajor = ""
                     End If
                 End If
@@ -1679,7 +1679,7 @@ Partial Public Class CDataServer
             If Not oData.Enabled Then
                 Return
             End If
-            If mbRequestsAllowed And oData.Handle = 0 And Not oData.SymbolType = enuSymbolType.Group And Not oData.PairTrader Then
+            If mbRequestsAllowed And oData.Handle = 0 And Not oData.SymbolType = enuSymbolType.enuSymbolTypeGroup And Not oData.PairTrader Then
                 oData.Handle = moRTProvider.OpenSymbol(sSymbol, sCountry, sExchange, nSymbolType, mbRequestPrePostMarketData)
                 ' Handle 0 means no subscription. Raising here sends it to the logged catch, with
                 ' the handle still 0.
@@ -1702,13 +1702,13 @@ Partial Public Class CDataServer
                     mnNumSymbols = mcolHandles.Count
                 End If
                 ' Custom symbols pass False, all others True.
-                oData.SetFieldInterest(Not oData.SymbolType = enuSymbolType.Custom, "CDataServer.OpenHandle")
+                oData.SetFieldInterest(Not oData.SymbolType = enuSymbolType.enuCustomBasket, "CDataServer.OpenHandle")
                 ' A symbol held in an open position in any account of the default broker gets High
                 ' priority.
                 If goBrokerManager.DefaultBroker IsNot Nothing AndAlso goBrokerManager.DefaultBroker.OpenPositionCollection IsNot Nothing Then
                     For Each oAccount As IAccount In goBrokerManager.DefaultBroker.AccountCollection.Accounts
                         If goBrokerManager.DefaultBroker.OpenPositionCollection.ContainsPosition(oAccount.AccountName, oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType) Then
-                            SetSymbolPriority("Position", oData.Handle, enuEventPriority.High)
+                            SetSymbolPriority("Position", oData.Handle, enuEventPriority.enuPriorityHighest)
                         End If
                     Next
                 End If
@@ -1741,7 +1741,7 @@ Partial Public Class CDataServer
                     mcolHandles.Remove(oData.Handle)
                 End If
                 goEventProcessingManager.RemoveEvent(oData.Handle)
-                oData.EventsPriority = enuEventPriority.Normal
+                oData.EventsPriority = enuEventPriority.enuPriorityNone
                 ' Zeroing the handle lets OpenHandle open a new one later.
                 oData.Handle = 0
             End If
@@ -1832,7 +1832,7 @@ Partial Public Class CDataServer
             goProcess.ProcessMajor = TL("%1: Requesting %2 data...", oData.Symbol, sPeriod)
             ' Minute bars may download at a smaller compression that fits the daily session; see
             ' DetermineDownloadCompression.
-            nDownloadCompression = DetermineDownloadCompression(nPeriodicity, nCompression, oData.TP(enuPeriodicity.Daily, 1))
+            nDownloadCompression = DetermineDownloadCompression(nPeriodicity, nCompression, oData.TP(enuPeriodicity.enuPeriodDaily, 1))
             moRTProvider.RequestData(oData.Handle, dStartDate, dEndDate, nNumRecs, nPeriodicity, nCompression, nDownloadCompression, mbRequestPrePostMarketData)
             ' Restarts the 15-second quiet period that CheckTimeouts waits for.
             mdLastDataChange = Timer
@@ -1864,7 +1864,7 @@ Partial Public Class CDataServer
                         If bRequestData Then
                             oData.RequestMissingData(True)
                         End If
-                        SetSymbolPriority("StrategySymbols", oData.Handle, enuEventPriority.High)
+                        SetSymbolPriority("StrategySymbols", oData.Handle, enuEventPriority.enuPriorityHighest)
                     End If
                 Next
             End If
@@ -1995,7 +1995,7 @@ Partial Public Class CDataServer
             goOTProcessCallback.IsGroupSymbol(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType, nSymbolClass, sRelativeSymbol)
         Else
             sRelativeSymbol = ""
-            nSymbolClass = enuSymbolClass.Normal
+            nSymbolClass = enuSymbolClass.enuDefault
         End If
         oRTData.SymbolClass = nSymbolClass
         oRTData.RelativeSymbol = sRelativeSymbol
@@ -2083,7 +2083,7 @@ Partial Public Class CDataServer
     ''' periodicities return nCompression unchanged.
     ''' </summary>
     Private Function DetermineDownloadCompression(nPeriodicity As enuPeriodicity, nCompression As Short, oTP As INSTradePeriodPC) As Short
-        If nPeriodicity <> enuPeriodicity.Minute Then
+        If nPeriodicity <> enuPeriodicity.enuPeriodMinutes Then
             Return nCompression
         End If
         Dim dClose As Date
@@ -2116,7 +2116,7 @@ Partial Public Class CDataServer
     ''' them.
     ''' </summary>
     Private Function IsRecoverableError(nError As enuErrorCode) As Boolean
-        Return Not (nError = enuErrorCode.LoggedInElsewhere Or nError = enuErrorCode.PasswordExpired Or nError = enuErrorCode.InvalidUsernameOrPassword Or nError = enuErrorCode.NotAuthorizedForProduct)
+        Return Not (nError = enuErrorCode.enuErrorAccountViolation Or nError = enuErrorCode.enuErrorPasswordExpired Or nError = enuErrorCode.enuErrorWrongUserNamePassword Or nError = enuErrorCode.enuErrorBadProductId)
     End Function
 
     ''' <summary>
@@ -2182,7 +2182,7 @@ Partial Public Class CDataServer
             Dim oPeriod As CPeriod = colPeriods.Values(i)
             Dim oNext As CPeriod
             Dim oCurrent As CPeriod = oPeriod
-            If CPeriod.IsIntradayPeriodicity(oCurrent.Periodicity) OrElse oCurrent.Periodicity = enuPeriodicity.Daily AndAlso oCurrent.Compression = 1 Then
+            If CPeriod.IsIntradayPeriodicity(oCurrent.Periodicity) OrElse oCurrent.Periodicity = enuPeriodicity.enuPeriodDaily AndAlso oCurrent.Compression = 1 Then
                 alSorted.Add(oPeriod)
                 i += 1
             Else
@@ -2198,18 +2198,18 @@ Partial Public Class CDataServer
                     oNext = colPeriods.Values(nNext)
                 Loop
                 If oNext IsNot Nothing Then
-                    If oCurrent.Periodicity = enuPeriodicity.Daily Then
+                    If oCurrent.Periodicity = enuPeriodicity.enuPeriodDaily Then
                         dDate1 = Now.AddDays(oCurrent.Compression)
-                    ElseIf oCurrent.Periodicity = enuPeriodicity.Weekly Then
+                    ElseIf oCurrent.Periodicity = enuPeriodicity.enuPeriodWeekly Then
                         dDate1 = Now.AddDays(5 * oCurrent.Compression)
-                    ElseIf oCurrent.Periodicity = enuPeriodicity.Monthly Then
+                    ElseIf oCurrent.Periodicity = enuPeriodicity.enuPeriodMonthly Then
                         dDate1 = Now.AddDays(30)
                     End If
-                    If oNext.Periodicity = enuPeriodicity.Daily Then
+                    If oNext.Periodicity = enuPeriodicity.enuPeriodDaily Then
                         dDate2 = Now.AddDays(oNext.Compression)
-                    ElseIf oNext.Periodicity = enuPeriodicity.Weekly Then
+                    ElseIf oNext.Periodicity = enuPeriodicity.enuPeriodWeekly Then
                         dDate2 = Now.AddDays(5 * oNext.Compression)
-                    ElseIf oNext.Periodicity = enuPeriodicity.Monthly Then
+                    ElseIf oNext.Periodicity = enuPeriodicity.enuPeriodMonthly Then
                         dDate2 = Now.AddDays(30)
                     End If
                     ' Whichever maps to the earlier trade date goes first. Example: the current
@@ -2252,13 +2252,13 @@ Partial Public Class CDataServer
                 For Each oAccount As IAccount In goBrokerManager.DefaultBroker.AccountCollection.Accounts
                     nCount = goBrokerManager.DefaultBroker.OpenPositionCollection.GetSymbols(oAccount.AccountName, asSymbols, asCountries, asExchanges, anSymbolTypes)
                     For i = 0 To nCount - 1
-                        SetSymbolPriority(asSymbols(i), asCountries(i), asExchanges(i), anSymbolTypes(i), "Position", enuEventPriority.High)
+                        SetSymbolPriority(asSymbols(i), asCountries(i), asExchanges(i), anSymbolTypes(i), "Position", enuEventPriority.enuPriorityHighest)
                     Next
                 Next
             End If
             For Each oData As CRTData In mcolHandles.Values
                 If oData.HasUIReferences() Then
-                    moRTProvider.SetSymbolPriority("Chart", oData.Handle, enuEventPriority.High)
+                    moRTProvider.SetSymbolPriority("Chart", oData.Handle, enuEventPriority.enuPriorityHighest)
                 End If
             Next
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sProcess)

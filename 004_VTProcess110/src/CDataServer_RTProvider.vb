@@ -48,7 +48,7 @@ Partial Public Class CDataServer
         mnEvents = mnEvents + 1
         mnEventsProcessed = mnEventsProcessed + 1
         If goProfile IsNot Nothing Then
-            If (goProfile.ProfileMode = enuProfileMode.Profile_Load) Then Return
+            If (goProfile.ProfileMode = enuProfileMode.enuInvalid) Then Return
         End If
 
         sMessage = Trim(sMessage)
@@ -113,7 +113,7 @@ Partial Public Class CDataServer
         Log("RealTime OnDisconnect: " & RTStatusString(nErrCode))
 
         ' WrongStatus also pauses the data server, in addition to the usual disconnect handling.
-        If nErrCode = enuErrorCode.WrongStatus Then
+        If nErrCode = enuErrorCode.enuErrorProgramaticDisconnect Then
             goProcess.PauseDataServer(False)
         End If
 
@@ -188,12 +188,12 @@ Partial Public Class CDataServer
         Dim dtETTime As Date = Now
 
         For i As Integer = 0 To nNumFieldChanges - 1
-            If Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.Ask) >= 0 Then
+            If Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.enuFieldAsk) >= 0 Then
                 mnNumAsksTotal += 1
                 mnNumAsksInterval += 1
             End If
 
-            If Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.Bid) >= 0 Then
+            If Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.enuFieldBid) >= 0 Then
                 mnNumBidsTotal += 1
                 mnNumBidsInterval += 1
             End If
@@ -201,7 +201,7 @@ Partial Public Class CDataServer
             Dim oDate As Date
             Dim nIdx As Integer
             Dim nLagging As Integer
-            nIdx = Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.TradeAt)
+            nIdx = Array.BinarySearch(pArrFieldChanges(i).anFields, enuField.enuFieldTradeTime)
             If nIdx >= 0 Then
                 oDate = CType(pArrFieldChanges(i).aoValues(nIdx), Date)
                 ' There are 10,000 ticks per millisecond. A trade stamped 250 ms ago gives
@@ -277,7 +277,7 @@ Partial Public Class CDataServer
 
 
             ' Stored bars are deleted first so the reloads below fetch the corrected data.
-            moRTLoadSave.DeleteSymbol(sSymbol, sCountry, sExchange, nSymbolType, "", enuProfileMode.Profile_Save, nPeriodicity, nCompression, True)
+            moRTLoadSave.DeleteSymbol(sSymbol, sCountry, sExchange, nSymbolType, "", enuProfileMode.enuRT, nPeriodicity, nCompression, True)
 
             ' "*" for country, exchange or symbol, or -1 for the type, acts as a wildcard.
             ' Wildcard parts take each object's own value, so only the concrete parts decide the

@@ -184,7 +184,7 @@ Imports ZenveLor
             ' Only composite symbols keep their list name. For every other type the list is
             ' blanked, so the same symbol requested from different lists shares one object and one
             ' key.
-            If nSymbolType <> enuSymbolType.Composite Then
+            If nSymbolType <> enuSymbolType.enuSymbolTypeComposite Then
                 sList = ""
             End If
 
@@ -460,25 +460,25 @@ Imports ZenveLor
             End If
 
             Select Case nSymbolType
-                Case enuSymbolType.Commodity
+                Case enuSymbolType.enuSymbolTypeCommodity
                     sKey = sKey & "Commodity"
-                Case enuSymbolType.CompiledFund
+                Case enuSymbolType.enuSymbolTypeFund
                     sKey = sKey & "Fund"
-                Case enuSymbolType.Future
+                Case enuSymbolType.enuSymbolTypeFuture
                     sKey = sKey & "Future"
-                Case enuSymbolType.FutureSpread
+                Case enuSymbolType.enuSymbolTypeFutureSpread
                     sKey = sKey & "FutureSpread"
-                Case enuSymbolType.Group
+                Case enuSymbolType.enuSymbolTypeGroup
                     sKey = sKey & "Group"
-                Case enuSymbolType.Index
+                Case enuSymbolType.enuSymbolTypeIndex
                     sKey = sKey & "Index"
-                Case enuSymbolType.Invalid
+                Case enuSymbolType.enuSymbolTypeInvalid
                     sKey = sKey & "Invalid"
-                Case enuSymbolType.Stock
+                Case enuSymbolType.enuSymbolTypeStock
                     sKey = sKey & "Stock"
-                Case enuSymbolType.StockSpread
+                Case enuSymbolType.enuSymbolTypeStockSpread
                     sKey = sKey & "StockSpread"
-                Case enuSymbolType.Composite
+                Case enuSymbolType.enuSymbolTypeComposite
                     sKey = sKey & "Composite"
                 ' Types without a named case are appended through Format, so they still produce a
                 ' key instead of failing.

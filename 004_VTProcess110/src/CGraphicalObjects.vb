@@ -309,13 +309,13 @@ Public Class CGraphicalObjects
             pgo.EnumBegin("")
             While pgo.EnumNextSBlob(nType, sName, abGOTarget)
                 Select Case nType
-                    Case enuGraphType.eGraphAlert
+                    Case enuGraphType.enuGraphTypeAlert
                         settings = New VTGraphs110.CDrawAlert()
 
-                    Case enuGraphType.eGraphEights
+                    Case enuGraphType.enuGraphTypeEights
                         settings = New VTGraphs110.CDrawEights()
 
-                    Case enuGraphType.eGraphBasicTrendline, enuGraphType.eGraphTrendSegment, enuGraphType.eGraphRetracementTrendline
+                    Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay
                         settings = New VTGraphs110.CDrawTrendline()
 
                     Case Else
@@ -326,7 +326,7 @@ Public Class CGraphicalObjects
                     ' An item is dropped only when its alert flag is set and its tag matches.
                     ' Every matching item is dropped, and deleteGraph holds the last one. Items of
                     ' other types are copied without parsing.
-                    If CType(settings.GetProperties(enuGraphProperty.ePrTrendLineAlert), Boolean) And CInt(settings.GetTag) = lTag Then
+                    If CType(settings.GetProperties(enuTrendlineProp.enuLinePropAlert), Boolean) And CInt(settings.GetTag) = lTag Then
                         bAddSetting = True
                         deleteGraph = settings
                     Else
@@ -388,7 +388,7 @@ Public Class CGraphicalObjects
             pgo.EnumBegin("")
             While pgo.EnumNextSBlob(nType, sName, abGOTarget)
                 ' Only fulcrums are parsed, and the tag alone decides; no alert flag is checked.
-                If nType = enuGraphType.eGraphFulcrum Then
+                If nType = enuGraphType.enuGraphTypeFulcrum Then
                     settings = New VTGraphs110.CDrawFulcrum()
                     settings.SetSettings(abGOTarget)
                     If CInt(settings.GetTag()) = lTag Then
@@ -446,13 +446,13 @@ Public Class CGraphicalObjects
             pgo.EnumBegin("")
             While pgo.EnumNextSBlob(nType, sName, abGOTarget)
                 Select Case nType
-                    Case enuGraphType.eGraphAlert
+                    Case enuGraphType.enuGraphTypeAlert
                         settings = New VTGraphs110.CDrawAlert()
 
-                    Case enuGraphType.eGraphEights
+                    Case enuGraphType.enuGraphTypeEights
                         settings = New VTGraphs110.CDrawEights()
 
-                    Case enuGraphType.eGraphBasicTrendline, enuGraphType.eGraphTrendSegment, enuGraphType.eGraphRetracementTrendline
+                    Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay
                         settings = New VTGraphs110.CDrawTrendline()
 
                     Case Else
@@ -462,12 +462,12 @@ Public Class CGraphicalObjects
                     settings.SetSettings(abGOTarget)
                     ' The matching item is re-serialized in place. Every other item keeps its
                     ' original bytes, so item order is preserved.
-                    If CType(settings.GetProperties(enuGraphProperty.ePrTrendLineAlert), Boolean) And CInt(settings.GetTag()) = lTag Then
+                    If CType(settings.GetProperties(enuTrendlineProp.enuLinePropAlert), Boolean) And CInt(settings.GetTag()) = lTag Then
                         deleteGraph = settings
-                        deleteGraph.SetProperties(enuGraphProperty.ePrTrendLineAlertEnable, bEnable)
+                        deleteGraph.SetProperties(enuTrendlineProp.enuLinePropAlertEnabled, bEnable)
                         ' Eights items also carry which alert line is active.
-                        If (deleteGraph.Type = enuGraphType.eGraphEights) Then
-                            deleteGraph.SetProperties(enuGraphProperty.ePr8ZHAlertLine, nAlertLine)
+                        If (deleteGraph.Type = enuGraphType.enuGraphTypeEights) Then
+                            deleteGraph.SetProperties(VTGraphs110.CDrawEights.enuEightsProp.enuEightsPropAlertLine, nAlertLine)
                         End If
                         abGOTarget = deleteGraph.GetSettings()
                         bAddSetting = True

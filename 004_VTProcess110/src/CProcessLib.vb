@@ -139,31 +139,31 @@ Public Class CProcessUtils
             sKey = sSymbol & ";" & sCountry & ";" & sExchangeName & ";"
 
             Select Case nSymbolType
-                Case enuSymbolType.Commodity
+                Case enuSymbolType.enuSymbolTypeCommodity
                     sKey = sKey & "Commodity"
 
-                Case enuSymbolType.CFund
+                Case enuSymbolType.enuSymbolTypeFund
                     sKey = sKey & "Fund"
 
-                Case enuSymbolType.Future
+                Case enuSymbolType.enuSymbolTypeFuture
                     sKey = sKey & "Future"
 
-                Case enuSymbolType.FutureSpread
+                Case enuSymbolType.enuSymbolTypeFutureSpread
                     sKey = sKey & "FutureSpread"
 
-                Case enuSymbolType.Group
+                Case enuSymbolType.enuSymbolTypeGroup
                     sKey = sKey & "Group"
 
-                Case enuSymbolType.Index
+                Case enuSymbolType.enuSymbolTypeIndex
                     sKey = sKey & "Index"
 
-                Case enuSymbolType.Invalid
+                Case enuSymbolType.enuSymbolTypeInvalid
                     sKey = sKey & "Invalid"
 
-                Case enuSymbolType.Stock
+                Case enuSymbolType.enuSymbolTypeStock
                     sKey = sKey & "Stock"
 
-                Case enuSymbolType.StockSpread
+                Case enuSymbolType.enuSymbolTypeStockSpread
                     sKey = sKey & "StockSpread"
 
                 Case Else
@@ -283,7 +283,7 @@ Public Class CProcessUtils
         ' the ByRef outputs.
         Try
             ' default
-            nBasePeriodicity = enuPeriodicity.Minute
+            nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
             nBaseCompression = 1
 
             If goVote Is Nothing Then
@@ -302,8 +302,8 @@ Public Class CProcessUtils
             End If
 
             ' A period with no base periodicity is treated as one-minute data.
-            If oPeriod.BasePeriodicity = enuPeriodicity.None Then
-                nBasePeriodicity = enuPeriodicity.Minute
+            If oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
                 nBaseCompression = 1
                 Return
             End If

@@ -282,8 +282,8 @@ Partial Public Class CRTData
 
                         ' Real-time open and previous close are averaged with the same divisor,
                         ' even for members that contributed no bars.
-                        mfFieldOpen = mfFieldOpen + oRTData.GetRTFieldDouble(enuField.Open) / nMemberRTData
-                        mfFieldPrevClose = mfFieldPrevClose + oRTData.GetRTFieldDouble(enuField.PreviousClose) / nMemberRTData
+                        mfFieldOpen = mfFieldOpen + oRTData.GetRTFieldDouble(enuField.enuFieldOpen) / nMemberRTData
+                        mfFieldPrevClose = mfFieldPrevClose + oRTData.GetRTFieldDouble(enuField.enuFieldPrevClose) / nMemberRTData
                     End If
                 Next oRTData
 
@@ -326,8 +326,8 @@ Partial Public Class CRTData
         Dim fNewRatioLastBar As Single = 0
         Dim mnDetrendRatios As Single() = Nothing
 
-        If mnSymbolType = enuSymbolType.OptionSpread OrElse _
-               mnSymbolType = enuSymbolType.StockSpread Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse _
+               mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
 
             With maryPCS(nIndex)
                 Dim oDP As VTVotingEngine110.CDP = .oDP
@@ -372,7 +372,7 @@ Partial Public Class CRTData
                 Dim fPriceFactor2 As Single
 
                 ' Price factors apply only to stock spreads; option spreads use 1.
-                If mnSymbolType = enuSymbolType.StockSpread Then
+                If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                     fPriceFactor1 = CType(oDP3.ProfitData.PriceFactor, Single)
                     fPriceFactor2 = CType(oDP4.ProfitData.PriceFactor, Single)
                 Else
@@ -406,7 +406,7 @@ Partial Public Class CRTData
 
                 dDate = oDP3.Date(nRecord1)
 
-                If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.Ratio Then
+                If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.PriceRatio Then
 
                     If bSym1 = True Then
                         fOpen = (oDP3.Open(nRecord1) * fPriceFactor1) / oDP4.Open(nRecord2) * fPriceFactor2
@@ -419,7 +419,7 @@ Partial Public Class CRTData
                     ' Detrended spread: sSym1 times fWt1, minus the other symbol times the last
                     ' detrend ratio. Example: closes 50 and 40 with ratio 0.8 and fWt1 = 1 give 50
                     ' - 32 = 18.
-                    If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                    If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                         fOpen = (oDP3.Open(nRecord1) * TIIf(bSym1, fOptionFactor1, -mnRatios(nDetrendIndex - 1)) * fPriceFactor1) + _
                                    (oDP4.Open(nRecord2) * TIIf(Not bSym1, fOptionFactor2, -mnRatios(nDetrendIndex - 1)) * fPriceFactor2)
                         fClose = (oDP3.Close(nRecord1) * TIIf(bSym1, fOptionFactor1, -mnRatios(nDetrendIndex - 1)) * fPriceFactor1) + _
@@ -445,7 +445,7 @@ Partial Public Class CRTData
                 If bSym1 = True Then
                     oDP.RightEdgePairWeight1 = fOptionFactor1
                     If mtRatioSettings.UseDetrend OrElse _
-                        mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                        mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                         oDP.RightEdgePairWeight2 = mnRatios(nDetrendIndex - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor2
@@ -453,7 +453,7 @@ Partial Public Class CRTData
                 Else
                     oDP.RightEdgePairWeight1 = fOptionFactor2
                     If mtRatioSettings.UseDetrend OrElse _
-                        mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                        mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                         oDP.RightEdgePairWeight2 = mnRatios(nDetrendIndex - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor1
@@ -463,7 +463,7 @@ Partial Public Class CRTData
                 ' Without detrending, the ratio array holds the absolute value of fWt2 for every
                 ' record.
                 If mtRatioSettings.UseDetrend = False AndAlso _
-                    mtRatioSettings.RatioType <> enuPairRatioDateType.MostRecentDetrender Then
+                    mtRatioSettings.RatioType <> enuPairRatioDateType.Current Then
                     ReDim mnRatios(oDP.NumRec - 1)
 
                     For nRatioIndex As Integer = 0 To mnRatios.Length - 1
@@ -516,15 +516,15 @@ Partial Public Class CRTData
         Dim nMinRecs As Integer
         Dim mlCount As Int32 = 0
 
-        If mnSymbolType = enuSymbolType.OptionSpread OrElse _
-               mnSymbolType = enuSymbolType.StockSpread Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse _
+               mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
 
             With maryPCS(nIndex)
                 Dim oDP As VTVotingEngine110.CDP = .oDP
                 nMinRecs = .MinRecs
                 oDP.IsPairTrader = True
                 ' SpreadOperation is set to Ratio whatever RatioMethod is configured.
-                oDP.SpreadOperation = enuSpreadOperation.Ratio
+                oDP.SpreadOperation = enuSpreadOperation.DivisionAB
 
                 Dim oDP1 As CRTData
                 Dim oDP2 As CRTData
@@ -562,7 +562,7 @@ Partial Public Class CRTData
 
                 'apply pricefactor
 
-                If mnSymbolType = enuSymbolType.StockSpread Then
+                If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                     fPriceFactor1 = CType(oDP3.ProfitData.PriceFactor, Single)
                     fPriceFactor2 = CType(oDP4.ProfitData.PriceFactor, Single)
                 Else
@@ -682,7 +682,7 @@ Partial Public Class CRTData
                     'sometimes due to timezone difference index can go over one period,
                     If nOutIndex < oDP.NumRec Then
 
-                        If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.Ratio Then
+                        If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.PriceRatio Then
                             aryDate(nOutIndex) = oDP3.Date(nRecordSym1)
 
                             If bSym1Used = True Then
@@ -699,13 +699,13 @@ Partial Public Class CRTData
                             aryTBO(nOutIndex) = oDP3.TBO(nRecordSym1)
                             nOutIndex += 1
 
-                        ElseIf mtRatioSettings.RatioMethod <> enuSymPairRatioMethod.OverrideWeight OrElse _
-                            (mtRatioSettings.RatioMethod = enuSymPairRatioMethod.OverrideWeight AndAlso _
+                        ElseIf mtRatioSettings.RatioMethod <> enuSymPairRatioMethod.ATRRatio OrElse _
+                            (mtRatioSettings.RatioMethod = enuSymPairRatioMethod.ATRRatio AndAlso _
                             mlCount >= mtRatioSettings.DetrendPeriod) Then
 
                             aryDate(nOutIndex) = oDP3.Date(nRecordSym1)
 
-                            If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                            If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                                 ' mnRatios is indexed by output bar, not by source record, so the
                                 ' ratio array must stay aligned with the bars written here.
                                 aryOpen(nOutIndex) = oDP3.Open(nRecordSym1) * TIIf(bSym1Used, fOptionFactor1, -mnRatios(nOutIndex)) * fPriceFactor1 + _
@@ -736,7 +736,7 @@ Partial Public Class CRTData
                 If bSym1Used = True Then
                     oDP.RightEdgePairWeight1 = fOptionFactor1
                     If mtRatioSettings.UseDetrend OrElse _
-                        mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                        mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                         oDP.RightEdgePairWeight2 = -mnRatios(mnRatios.Length - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor2
@@ -746,7 +746,7 @@ Partial Public Class CRTData
                 Else
                     oDP.RightEdgePairWeight1 = fOptionFactor2
                     If mtRatioSettings.UseDetrend OrElse _
-                        mtRatioSettings.RatioType = enuPairRatioDateType.MostRecentDetrender Then
+                        mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
                         oDP.RightEdgePairWeight2 = -mnRatios(mnRatios.Length - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor1
@@ -766,7 +766,7 @@ Partial Public Class CRTData
                     ReDim Preserve aryVolume(nOutIndex - 1)
                     ReDim Preserve aryTBO(nOutIndex - 1)
                     ReDim Preserve aryOpenInt(nOutIndex - 1)
-                    If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.OverrideWeight Then
+                    If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.ATRRatio Then
                         If Not mnRatios Is Nothing Then
                             ' Shifts the ratios left by DetrendPeriod so ratio 0 lines up with the
                             ' first bar after the warm-up. Example: DetrendPeriod 20 moves
@@ -782,7 +782,7 @@ Partial Public Class CRTData
                 ' Without detrending, every ratio is the constant absolute value of fWt2, one
                 ' entry per output bar.
                 If mtRatioSettings.UseDetrend = False AndAlso _
-                    mtRatioSettings.RatioType <> enuPairRatioDateType.MostRecentDetrender Then
+                    mtRatioSettings.RatioType <> enuPairRatioDateType.Current Then
                     ReDim Preserve mnRatios(nOutIndex - 1)
 
                     Dim fValue As Single = Math.Abs(TIIf(bSym1Used, fOptionFactor2, fOptionFactor1))

@@ -23,11 +23,11 @@ Partial Public Class CRTData
 
         Try
             ' Futures count as end-of-day for every periodicity except minute and tick.
-            bEODFutures = (oDp1.SymbolType = enuSymbolType.csFuture AndAlso oDp1.Periodicity <> enuPeriodicity.Minute AndAlso oDp1.Periodicity <> enuPeriodicity.Tick)
+            bEODFutures = (oDp1.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso oDp1.Periodicity <> enuPeriodicity.enuPeriodMinutes AndAlso oDp1.Periodicity <> enuPeriodicity.enuPeriodTicks)
 
-            If tRatioSettings.RatioMethod = enuSymPairRatioMethod.Beta Then
+            If tRatioSettings.RatioMethod = enuSymPairRatioMethod.BetaRatio Then
                 tSym.sSymbol = tRatioSettings.sBetaRefSymbol
-                If Not goOTProcessCallback.ResolveSymbolEx(tRatioSettings.sBetaRefSymbol, "US", "", enuSymbolType.csUnknown, tSym, tResolved) Then
+                If Not goOTProcessCallback.ResolveSymbolEx(tRatioSettings.sBetaRefSymbol, "US", "", enuSymbolType.enuSymbolTypeInvalid, tSym, tResolved) Then
                     Return False
                 End If
 
@@ -51,7 +51,7 @@ Partial Public Class CRTData
                 ' The count includes both ends, so a range of one bar gives 1. In the Beta
                 ' branch afRatio is not resized here.
                 nDpSize = oDp1.TradePeriodPC.NumTradeBarsBetween(dStartDate, dEndDate) + 1
-            ElseIf tRatioSettings.RatioMethod <> enuSymPairRatioMethod.FixedRatio Then
+            ElseIf tRatioSettings.RatioMethod <> enuSymPairRatioMethod.Division Then
                 FindTheDateRangeToCoverAllDPs(oDp1, oDP2, Nothing, dStartDate, dEndDate, bEODFutures)
                 MakeDpsWithSameStartDate(oDp1, oDP2, Nothing, dStartDate, dEndDate)
                 nDpSize = oDp1.TradePeriodPC.NumTradeBarsBetween(dStartDate, dEndDate) + 1
@@ -115,7 +115,7 @@ Partial Public Class CRTData
         ' summed. Composite components are summed only when every component is one.
         bPartialCalc = False
         For Each oComponent In mcolRTData.Values
-            If oComponent.SymbolType <> enuSymbolType.csComposite Then
+            If oComponent.SymbolType <> enuSymbolType.enuSymbolTypeComposite Then
                 bPartialCalc = True
                 Exit For
             End If
@@ -154,7 +154,7 @@ Partial Public Class CRTData
                         mfFieldNetPct = 0
 
                         For Each oComponent In mcolRTData.Values
-                            If bPartialCalc = False OrElse oComponent.SymbolType <> enuSymbolType.csComposite Then
+                            If bPartialCalc = False OrElse oComponent.SymbolType <> enuSymbolType.enuSymbolTypeComposite Then
                                 oCompDP = oComponent.DPObject(maryPCS(nIndex).oPeriod.Periodicity, maryPCS(nIndex).oPeriod.Compression)
                                 nCompRec = oCompDP.NumRec - 1
                                 If nCompRec >= 0 Then
@@ -172,21 +172,21 @@ Partial Public Class CRTData
 
                                     oDP.SetPrice(nDPRec, fOpen, fHigh, fLow, fClose, fVolume, oDP.OpenInt(nDPRec))
 
-                                    mfFieldHigh = mfFieldHigh + oComponent.GetRTFieldDouble(enuField.csHigh) / nNumActual
-                                    mfFieldLow = mfFieldLow + oComponent.GetRTFieldDouble(enuField.csLow) / nNumActual
-                                    mfFieldLast = mfFieldLast + oComponent.GetRTFieldDouble(enuField.csLast) / nNumActual
+                                    mfFieldHigh = mfFieldHigh + oComponent.GetRTFieldDouble(enuField.enuFieldHigh) / nNumActual
+                                    mfFieldLow = mfFieldLow + oComponent.GetRTFieldDouble(enuField.enuFieldLow) / nNumActual
+                                    mfFieldLast = mfFieldLast + oComponent.GetRTFieldDouble(enuField.enuFieldLast) / nNumActual
                                     ' Close follows the running average of the last prices,
                                     ' not the components' close fields.
                                     mfFieldClose = mfFieldLast
-                                    mfFieldVolume = mfFieldVolume + oComponent.GetRTFieldDouble(enuField.csVolume) / nNumActual
-                                    mfFieldBid = mfFieldBid + oComponent.GetRTFieldDouble(enuField.csBid) / nNumActual
-                                    mfFieldAsk = mfFieldAsk + oComponent.GetRTFieldDouble(enuField.csAsk) / nNumActual
-                                    mfFieldNet = mfFieldNet + oComponent.GetRTFieldDouble(enuField.csChange) / nNumActual
-                                    mfFieldNetPct = mfFieldNetPct + oComponent.GetRTFieldDouble(enuField.csChangePct) / nNumActual
+                                    mfFieldVolume = mfFieldVolume + oComponent.GetRTFieldDouble(enuField.enuFieldVolume) / nNumActual
+                                    mfFieldBid = mfFieldBid + oComponent.GetRTFieldDouble(enuField.enuFieldBid) / nNumActual
+                                    mfFieldAsk = mfFieldAsk + oComponent.GetRTFieldDouble(enuField.enuFieldAsk) / nNumActual
+                                    mfFieldNet = mfFieldNet + oComponent.GetRTFieldDouble(enuField.enuFieldNet) / nNumActual
+                                    mfFieldNetPct = mfFieldNetPct + oComponent.GetRTFieldDouble(enuField.enuFieldNetPct) / nNumActual
                                     ' mdFieldTradeTime is not reset, so it only moves forward
                                     ' to the latest component trade time.
-                                    If oComponent.GetRTFieldDate(enuField.csTradeDateTime) > mdFieldTradeTime Then
-                                        mdFieldTradeTime = oComponent.GetRTFieldDate(enuField.csTradeDateTime)
+                                    If oComponent.GetRTFieldDate(enuField.enuFieldTradeTime) > mdFieldTradeTime Then
+                                        mdFieldTradeTime = oComponent.GetRTFieldDate(enuField.enuFieldTradeTime)
                                     End If
                                 End If
                             End If
@@ -208,7 +208,7 @@ Partial Public Class CRTData
         ' are no daily bars.
         Call SetDatabaseFields()
 
-        oDP = Me.DPObject(enuPeriodicity.Daily, 1)
+        oDP = Me.DPObject(enuPeriodicity.enuPeriodDaily, 1)
         If Not (oDP Is Nothing) Then
             ' With no daily bars, or no daily DP, the 52-week fields keep their previous
             ' values.
@@ -233,7 +233,7 @@ Partial Public Class CRTData
     Private Sub SetDatabaseFields()
         Dim dRet As Double
         ' Non-equities have their shares outstanding, earnings date and estimate cleared.
-        If mnSymbolType <> enuSymbolType.csEquity Then
+        If mnSymbolType <> enuSymbolType.enuSymbolTypeStock Then
             Me.mdFieldSharesOutstanding = 0
             Me.mdEarningsDate = Nothing
             Me.mfConsensusEstimate = 0
@@ -364,7 +364,7 @@ Partial Public Class CRTData
 
         If dLastSaved < dStartDate Then Return dStartDate
 
-        If oTP.Periodicity = enuPeriodicity.Minute Then
+        If oTP.Periodicity = enuPeriodicity.enuPeriodMinutes Then
             ' For minute bars the cutoff is the end of the first bar; otherwise it is 30
             ' minutes after the start date's close. Example: 5-minute bars starting at 9:30
             ' keep the start for a save at 9:33 and move on for one at 9:35.

@@ -113,7 +113,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
         Dim sNativeInfo As String = String.Empty
 
         Try
-            If nSymbolType = enuSymbolType.SynthIndex Or nSymbolType = enuSymbolType.Group Then Return True Else Return False
+            If nSymbolType = enuSymbolType.enuSymbolTypeGroup Or nSymbolType = enuSymbolType.enuSymbolTypeGroup Then Return True Else Return False
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
@@ -156,7 +156,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
                 If bForceLoad = False Then Exit Sub
             End If
 
-            If Not (Me.mnSymbolType = enuSymbolType.PairTrader) And Not Me.mnSymbolType = enuSymbolType.SynthTrader Then
+            If Not (Me.mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread) And Not Me.mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
                     Exit Sub
             End If
             
@@ -180,7 +180,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
                 'Hard code the defaults - I hope this never runs
                     mtRatioSettings.sBetaRefSymbol = (goProfileIni.LoadData("PairTraderModule", "BetaRefSymbol", "$SPX"))
                     mtRatioSettings.DetrendPeriod = (goProfileIni.LoadData("PairTraderModule", "DetrendPeriod", 10))
-                    mtRatioSettings.RatioMethod = (goProfileIni.LoadData("PairTraderModule", "RatioMethod", CInt(enuSymPairRatioMethod.Historical)))
+                    mtRatioSettings.RatioMethod = (goProfileIni.LoadData("PairTraderModule", "RatioMethod", CInt(enuSymPairRatioMethod.PriceRatio)))
                     mtRatioSettings.RatioLookbackPeriod = (goProfileIni.LoadData("PairTraderModule", "SpreadRatioPeriod", 90))
                     mtRatioSettings.UseDetrend = (goProfileIni.LoadData("PairTraderModule", "UseDetrend", True))
 
@@ -196,7 +196,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
                 mtRatioSettings.RatioType = CInt(ScreenForNull(oRec.Fields(5).Value, 0))
                 ' RatioDate is read only for SpecificDate; otherwise DateTime.MinValue marks it as
                 ' unset.
-                If mtRatioSettings.RatioType = enuPairRatioDateType.SpecificDate Then
+                If mtRatioSettings.RatioType = enuPairRatioDateType.FloatDate Then
                     mtRatioSettings.RatioDate = CDate(oRec.Fields(6).Value)
                 Else
                     mtRatioSettings.RatioDate = System.DateTime.MinValue
@@ -281,7 +281,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             If dStartDate = System.DateTime.MinValue Then
                 sngCp1 = oDp1.ArrClose
                 sngCp2 = oDp2.ArrClose
-                If nRatioMethod = enuSymPairRatioMethod.DynamicRatio Then
+                If nRatioMethod = enuSymPairRatioMethod.BetaRatio Then
                     sngCpRef = oDpRef.ArrClose
                 End If
             Else
@@ -291,13 +291,13 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
 
             ' Futures legs are scaled by PriceFactor before any ratio is taken, so both legs are
             ' compared in scaled units.
-            If oDp1.SymbolType = enuSymbolType.Futures Then sngCp1 = CalculateFuturePrices(sngCp1, oDp1.ProfitData.PriceFactor)
-            If oDp2.SymbolType = enuSymbolType.Futures Then sngCp2 = CalculateFuturePrices(sngCp2, oDp2.ProfitData.PriceFactor)
+            If oDp1.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sngCp1 = CalculateFuturePrices(sngCp1, oDp1.ProfitData.PriceFactor)
+            If oDp2.SymbolType = enuSymbolType.enuSymbolTypeFuture Then sngCp2 = CalculateFuturePrices(sngCp2, oDp2.ProfitData.PriceFactor)
 
             nSize = sngCp1.Length
 
             ' With the Fixed method every bar gets ratio 1.0 and no detrend is applied.
-            If nRatioMethod = enuSymPairRatioMethod.Fixed Then
+            If nRatioMethod = enuSymPairRatioMethod.Division Then
                 ReDim afRatio(0 To nSize - 1)
                 For a = 0 To afRatio.Length - 1
                     afRatio(a) = 1.0
@@ -309,8 +309,8 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             End If
             ReDim sngRatio(0 To nSize - 1)
             Select Case nRatioMethod
-            Case enuSymPairRatioMethod.Historical
-                If nRatioType = enuPairRatioDateType.Lookback Then
+            Case enuSymPairRatioMethod.PriceRatio
+                If nRatioType = enuPairRatioDateType.Dynamic Then
                     Call AverageHistoricalRatio(sngCp1, sngCp2, nSPreadRatioPeriod, sngTmpRatio)
                     If bDetrend = False Then
                         afRatio = sngTmpRatio
@@ -331,8 +331,8 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
                         sngRatio(a) = sngCp2(a) * fRatio
                     Next a
                 End If
-            Case enuSymPairRatioMethod.DynamicRatio
-                If nRatioType = enuPairRatioDateType.Lookback Then
+            Case enuSymPairRatioMethod.BetaRatio
+                If nRatioType = enuPairRatioDateType.Dynamic Then
                     If afRatio Is Nothing Then
                         If dStartDate <> System.DateTime.MinValue Then
                             'calculate over a date range
@@ -397,7 +397,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
         'beta calculation takes nDetrend periods to start to stabilize so the data wont be ready -
         'this is configured through the spreads manager - when dynamid ratio type and the detrend period is changed
         'the Spread lookback period is reset to the nDetrendPeriod
-        If nRatioType = enuSymPairRatioMethod.DynamicRatio Or nRatioType = enuSymPairRatioMethod.CointEngle Then
+        If nRatioType = enuSymPairRatioMethod.BetaRatio Or nRatioType = enuSymPairRatioMethod.SDRRatio Then
             lCalcOffset = nDetrendPeriod
         Else
             lCalcOffset = 0
@@ -438,13 +438,13 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             If oDp Is Nothing OrElse oDp.NumRec = 0 Then Return Nothing
             dPfactor = oDp.ProfitData.PriceFactor
             Select Case nPriceType
-            Case enuPrice.Close
+            Case enuPrice.enuClose
                 sngCp = oDp.ArrClose
-            Case enuPrice.High
+            Case enuPrice.enuHigh
                 sngCp = oDp.ArrHigh
-            Case enuPrice.Low
+            Case enuPrice.enuLow
                 sngCp = oDp.ArrLow
-            Case enuPrice.Open
+            Case enuPrice.enuOpen
                 sngCp = oDp.ArrOpen
             End Select
             sngFutures = CalculateFuturePrices(sngCp, dPfactor)
@@ -492,7 +492,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
 
         Dim oNotify As IOTDataNotify
         ' Only SynthIndex and pair-trader composites react to child ticks.
-        If Not Me.mnSymbolType = enuSymbolType.SynthIndex AndAlso Not mbPairTrader Then Exit Sub
+        If Not Me.mnSymbolType = enuSymbolType.enuSymbolTypeGroup AndAlso Not mbPairTrader Then Exit Sub
         ' Acts only on the last tick of a trade, and updates the composite last bar before
         ' listeners hear of it.
         If Not bTrade Or Not bLastTick Then Exit Sub
@@ -518,7 +518,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
         Dim nChildCount As Integer
         Dim oRtChild As CRTData
 
-        If Not Me.mnSymbolType = enuSymbolType.SynthIndex AndAlso Not mbPairTrader Then Exit Sub
+        If Not Me.mnSymbolType = enuSymbolType.enuSymbolTypeGroup AndAlso Not mbPairTrader Then Exit Sub
 
         nChildCount = mcolRTData.Count
         If nChildCount <= 0 Then Exit Sub
@@ -554,7 +554,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
         Dim nPC As Integer
         Dim oNotify As IOTDataNotify
 
-        If Not Me.mnSymbolType = enuSymbolType.SynthIndex AndAlso Not mbPairTrader Then Exit Sub
+        If Not Me.mnSymbolType = enuSymbolType.enuSymbolTypeGroup AndAlso Not mbPairTrader Then Exit Sub
 
         Select Case nMessage
         Case enuDataChangedType.SymbolRenamed
@@ -595,7 +595,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
     Private Shared Function AllowRequestData(ByVal nPeriodicity As enuPeriodicity) As Boolean
 
         ' Requests are allowed only for time-based periodicities and ticks.
-        If Not CPeriod.IsTimeBased(nPeriodicity) AndAlso Not nPeriodicity = enuPeriodicity.Tick Then Return False Else Return True
+        If Not CPeriod.IsTimeBased(nPeriodicity) AndAlso Not nPeriodicity = enuPeriodicity.enuPeriodTicks Then Return False Else Return True
 
     End Function
 
@@ -620,7 +620,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             If mbOptionChainUpdated AndAlso mnHandle <> 0 Then Exit Sub
             mbOptionChainUpdated = True
             If Not ParseOptionSymbol(msSymbol, bIsOption, sParsedSymbol, dtExpiry, fStrikePrice) Then Exit Sub
-            oOptionable = goOptionsDataManager.LoadOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.OptionChain)
+            oOptionable = goOptionsDataManager.LoadOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.enuSymbolTypeOptionableEquity)
             If oOptionable Is Nothing Then Exit Sub
             ' dtExpiry now holds the current time, and the parsed expiry is not used after this.
             dtExpiry = System.DateTime.Now
@@ -629,7 +629,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             If dtExpiry.Subtract(oOptionable.LastUpdated).TotalSeconds < 5 Then
                 SetRTFieldsFromOptionable(oOptionable)
             Else
-                Call goOptionsDataManager.BeginUpdateOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.OptionChain, True, False, Nothing, AddressOf UpdateOptionableComplete)
+                Call goOptionsDataManager.BeginUpdateOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.enuSymbolTypeOptionableEquity, True, False, Nothing, AddressOf UpdateOptionableComplete)
             End If
             ' Pairs with the LoadOptionable call above.
             goOptionsDataManager.UnloadOptionable(oOptionable)
@@ -651,7 +651,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
         ' comes with the result.
         Call goOptionsDataManager.EndUpdateOptionable(oResult)
         If Not ParseOptionSymbol(msSymbol, bIsOption, sParsedSymbol, dtExpiry, fStrikePrice) Then Exit Sub
-        oOptionable = goOptionsDataManager.LoadOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.OptionChain)
+        oOptionable = goOptionsDataManager.LoadOptionable(sParsedSymbol, msCountry, msExchange, enuSymbolType.enuSymbolTypeOptionableEquity)
         If oOptionable Is Nothing Then Exit Sub
         SetRTFieldsFromOptionable(oOptionable)
         goOptionsDataManager.UnloadOptionable(oOptionable)

@@ -42,7 +42,7 @@ Partial Public Class CRTData
             ElseIf moLoadSave.DirectoryBased = True Then
                 ' Only directory-based sources have a file path; it is built for daily bars with a
                 ' compression of 1.
-                DataPathFull = moLoadSave.FullPath(msSymbol, msCountry, msExchange, mnSymbolType, msDataPath, Daily, 1)
+                DataPathFull = moLoadSave.FullPath(msSymbol, msCountry, msExchange, mnSymbolType, msDataPath, enuPeriodicity.enuPeriodDaily, 1)
             Else
                 DataPathFull = ""
             End If
@@ -185,7 +185,7 @@ HandleError:
             ' A spread or pair trader counts as loaded only when every dependent symbol is,
             ' checked recursively; with no dependents it reports True. Any error is logged and the
             ' property returns False.
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 For Each oDependent As CRTData In mcolRTData.Values
                     If Not oDependent.DataLoadDone Then
                         Return False
@@ -235,7 +235,7 @@ HandleError:
     '   Are indicators and history databases complete & up to date?
     Private ReadOnly Property DataSavedUpToDate() As Boolean
         Get
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 For Each oDependent As CRTData In mcolRTData.Values
                     If Not oDependent.DataSavedUpToDate Then
                         Return False
@@ -264,7 +264,7 @@ HandleError:
         Get
             On Error GoTo HandleError
 
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 For Each oDependent As CRTData In mcolRTData.Values
                     If Not oDependent.InitialDataLoaded Then
                         Return False
@@ -295,7 +295,7 @@ HandleError:
         Get
             On Error GoTo HandleError
 
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 For Each oDependent As CRTData In mcolRTData.Values
                     If Not oDependent.InitialDataLoadedPC(nPeriodicity, nCompression) Then
                         Return False
@@ -321,7 +321,7 @@ HandleError:
         Get
             On Error GoTo HandleError
 
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 Dim nPCIndex As Integer
                 For Each oDependent As CRTData In mcolRTData.Values
                     ' Periods marked Calculated are skipped; the spread is outdated as soon as any
@@ -360,7 +360,7 @@ HandleError:
         Get
             On Error GoTo HandleError
 
-            If mnSymbolType = enuSymbolType.Spread OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
                 For Each oDependent As CRTData In mcolRTData.Values
                     If oDependent.DataOutdatedPC(nPeriodicity, nCompression) Then
                         Return True
@@ -424,7 +424,7 @@ HandleError:
             ' The bitwise And Not clears only the FullOrdering flag and keeps every other class
             ' flag, so the class loses full ordering unless group trader 3 is authorized.
             If goSecurity.AuthorizedGroupTrader3 = False Then
-                mnSymbolClass = mnSymbolClass And Not enuSymbolClass.FullOrdering
+                mnSymbolClass = mnSymbolClass And Not enuSymbolClass.enuInvalid
             End If
         End Set
     End Property

@@ -262,10 +262,10 @@ Partial Public Class CRTData
 		Dim oLoadSave As INSLoadSave
 		Dim oNotify As IOTDataNotify
 		
-		If goWorld.ProfileMode = enuProfileMode.MODULATOR Then Exit Sub
+		If goWorld.ProfileMode = enuProfileMode.enuInvalid Then Exit Sub
 		If goDataServer.RTConnected = False Then Exit Sub
 		
-		If mnSymbolType = enuSymbolType.ST_SP500_SYMBOL Then Exit Sub
+		If mnSymbolType = enuSymbolType.enuSymbolTypeIndex Then Exit Sub
 		
 		oLoadSave = moLoadSave
 		
@@ -302,7 +302,7 @@ Partial Public Class CRTData
 			' periodicity and compression 0 rather than for one timeframe.
 			For	Each oNotify in mcolNotify
 				If Not oNotify Is Nothing Then
-					oNotify.NotifyChange(Me, enuDataChangedType.DataChangedTypeSymbol, enuPeriodicity.Undefined, 0)
+					oNotify.NotifyChange(Me, enuDataChangedType.DataChangedTypeSymbol, enuPeriodicity.enuPeriodInvalid, 0)
 				End If
 			Next oNotify
 		End SyncLock
@@ -581,7 +581,7 @@ Partial Public Class CRTData
             mnNumFieldInterest += 1
 
             ' Cached values are cleared for fields no longer requested, except on group symbols.
-            SetFieldInterest(mnSymbolType <> enuSymbolType.ST_GROUP_SYMBOL, sPROCEDURE)
+            SetFieldInterest(mnSymbolType <> enuSymbolType.enuSymbolTypeGroup, sPROCEDURE)
 
             ' A caught exception makes this return 0, which RemoveFieldInterest and
             ' UpdateFieldInterest ignore.
@@ -611,7 +611,7 @@ Partial Public Class CRTData
                 ' Zeroing the slot takes its bits out of the combined mask but keeps the other
                 ' handles' slot indexes valid.
                 malFieldInterest(lHandle) = 0
-                SetFieldInterest(mnSymbolType <> enuSymbolType.ST_GROUP_SYMBOL, sPROCEDURE)
+                SetFieldInterest(mnSymbolType <> enuSymbolType.enuSymbolTypeGroup, sPROCEDURE)
             End If
 
         Catch exc As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDetail)
@@ -636,7 +636,7 @@ Partial Public Class CRTData
                 ' Replaces the whole mask of this slot. Bits it held before are dropped unless
                 ' some other slot or the base set also requests them.
                 malFieldInterest(lHandle) = lFieldInterest
-                SetFieldInterest(mnSymbolType <> enuSymbolType.ST_GROUP_SYMBOL, sPROCEDURE)
+                SetFieldInterest(mnSymbolType <> enuSymbolType.enuSymbolTypeGroup, sPROCEDURE)
             End If
 
         Catch exc As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDetail)
@@ -665,16 +665,16 @@ Partial Public Class CRTData
             For nPC = 0 To mnPCCount - 1
                 ' One minutes or ticks timeframe is enough to add the open, high, low, close,
                 ' volume, net percent and previous close fields.
-                If (maryPCS(nPC).oPeriod.Periodicity = enuPeriodicity.Minutes) Or (maryPCS(nPC).oPeriod.Periodicity = enuPeriodicity.Ticks) Then
+                If (maryPCS(nPC).oPeriod.Periodicity = enuPeriodicity.enuPeriodMinutes) Or (maryPCS(nPC).oPeriod.Periodicity = enuPeriodicity.enuPeriodTicks) Then
                     bHistRequired = True
                 End If
             Next nPC
 
             ' Last trade time, close and trade size are requested in every case.
-            lField = enuField.fieldTimeLastTrade Or enuField.fieldClose Or enuField.fieldTradeSize
+            lField = enuField.enuFieldTradeTime Or enuField.enuFieldClose Or enuField.enuFieldTradeSize
             If bHistRequired Then
-                lField = lField Or enuField.fieldOpen Or enuField.fieldHigh Or enuField.fieldLow Or enuField.fieldClose Or enuField.fieldVolume
-                lField = lField Or enuField.fieldNetPct Or enuField.fieldPrevClose
+                lField = lField Or enuField.enuFieldOpen Or enuField.enuFieldHigh Or enuField.enuFieldLow Or enuField.enuFieldClose Or enuField.enuFieldVolume
+                lField = lField Or enuField.enuFieldNetPct Or enuField.enuFieldPrevClose
             End If
 
             ' The request is the union of all registered interests. Zeroed slots add nothing.
@@ -688,27 +688,27 @@ Partial Public Class CRTData
             ' example, when no interest includes fieldBid, mfFieldBid becomes 0 instead of keeping
             ' its last streamed value.
             If bResetFields Then
-                If (lField And enuField.fieldOpen) = 0 Then mfFieldOpen = 0#
-                If (lField And enuField.fieldHigh) = 0 Then mfFieldHigh = 0#
-                If (lField And enuField.fieldLow) = 0 Then mfFieldLow = 0#
-                If (lField And enuField.fieldClose) = 0 Then mfFieldLast = 0#
-                If (lField And enuField.fieldPrevClose) = 0 Then mfFieldPrevClose = 0#
+                If (lField And enuField.enuFieldOpen) = 0 Then mfFieldOpen = 0#
+                If (lField And enuField.enuFieldHigh) = 0 Then mfFieldHigh = 0#
+                If (lField And enuField.enuFieldLow) = 0 Then mfFieldLow = 0#
+                If (lField And enuField.enuFieldClose) = 0 Then mfFieldLast = 0#
+                If (lField And enuField.enuFieldPrevClose) = 0 Then mfFieldPrevClose = 0#
 
-                If (lField And enuField.fieldBid) = 0 Then mfFieldBid = 0#
-                If (lField And enuField.fieldAsk) = 0 Then mfFieldAsk = 0#
-                If (lField And enuField.fieldVolume) = 0 Then mfFieldVolume = 0#
-                If (lField And enuField.fieldOpenInt) = 0 Then mfFieldOpenInt = 0#
-                If (lField And enuField.fieldTradeSize) = 0 Then mfFieldTradeSize = 0#
-                If (lField And enuField.fieldBidSize) = 0 Then mfFieldBidSize = 0#
-                If (lField And enuField.fieldAskSize) = 0 Then mfFieldAskSize = 0#
-                If (lField And enuField.fieldBidExchange) = 0 Then msFieldBidExchange = ""
-                If (lField And enuField.fieldAskExchange) = 0 Then msFieldAskExchange = ""
-                If (lField And enuField.fieldTimeLastTrade) = 0 Then mdFieldTradeTime = #12:00:00 AM#
-                If (lField And enuField.field52WeekHigh) = 0 Then mfField52WeekHigh = 0#
-                If (lField And enuField.field52WeekLow) = 0 Then mfField52WeekLow = 0#
-                If (lField And enuField.fieldNet) = 0 Then mfFieldNet = 0#
-                If (lField And enuField.fieldNetPct) = 0 Then mfFieldNetPct = 0#
-                If (lField And enuField.fieldBidIndicator) = 0 Then msFieldBidIndicator = ""
+                If (lField And enuField.enuFieldBid) = 0 Then mfFieldBid = 0#
+                If (lField And enuField.enuFieldAsk) = 0 Then mfFieldAsk = 0#
+                If (lField And enuField.enuFieldVolume) = 0 Then mfFieldVolume = 0#
+                If (lField And enuField.enuFieldOpenInt) = 0 Then mfFieldOpenInt = 0#
+                If (lField And enuField.enuFieldTradeSize) = 0 Then mfFieldTradeSize = 0#
+                If (lField And enuField.enuFieldBidSize) = 0 Then mfFieldBidSize = 0#
+                If (lField And enuField.enuFieldAskSize) = 0 Then mfFieldAskSize = 0#
+                If (lField And enuField.enuFieldBidExchange) = 0 Then msFieldBidExchange = ""
+                If (lField And enuField.enuFieldAskExchange) = 0 Then msFieldAskExchange = ""
+                If (lField And enuField.enuFieldTradeTime) = 0 Then mdFieldTradeTime = #12:00:00 AM#
+                If (lField And enuField.enuField52WeekHigh) = 0 Then mfField52WeekHigh = 0#
+                If (lField And enuField.enuField52WeekLow) = 0 Then mfField52WeekLow = 0#
+                If (lField And enuField.enuFieldNet) = 0 Then mfFieldNet = 0#
+                If (lField And enuField.enuFieldNetPct) = 0 Then mfFieldNetPct = 0#
+                If (lField And enuField.enuFieldBidIndicator) = 0 Then msFieldBidIndicator = ""
             End If
 
         Catch exc As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrDetail)

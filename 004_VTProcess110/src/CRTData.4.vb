@@ -46,12 +46,12 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 ' The handle is added only once, while none exists.
                 If mnHandle = 0& Then
                     'add our handle
-                    eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuEventPriority_None, enuSymbolTestPriority.enuSTP_Low, enuSymbolTestPriority.enuSTP_PriorityResearchVoyeur)
+                    eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuPriorityNone, enuSymbolTestPriority.enuPriorityBulk, enuSymbolTestPriority.enuPriorityChart)
 
                     ' Priority is low only when there are no UI references and no event priority;
                     ' otherwise it is research priority.
-                    goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuCmdRequestAddHandle, Me, enuPeriodicity.enuPeriodIrrelevant, -1, Date.MinValue, Date.MinValue,
-                                                              -1, eSTP, enuProcessRequire.enuPR_Request, False, False)
+                    goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuOpenHandle, Me, enuPeriodicity.enuPeriodInvalid, -1, Date.MinValue, Date.MinValue,
+                                                              -1, eSTP, enuProcessRequire.None, False, False)
                 End If
 
                 'request initial data if needed
@@ -266,8 +266,8 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 .bDataSavedUpToDate = True
 
                 ' Periods without a base are fetched as 1-minute bars.
-                If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodNone Then
-                    nBasePeriodicity = enuPeriodicity.enuPeriodMinute
+                If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                    nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
                     nBaseCompression = 1
                 Else
                     nBasePeriodicity = .oPeriod.BasePeriodicity
@@ -279,12 +279,12 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 If .oPeriod.TimeBased Then
                     ' Minute periods end at the current data time; the others end at the trade
                     ' date of now.
-                    .dEndDate = IIf(.oPeriod.Periodicity = enuPeriodicity.enuPeriodMinute, DataNow(), .oTradePeriodPC.MakeTradeDate(DataNow))
+                    .dEndDate = IIf(.oPeriod.Periodicity = enuPeriodicity.enuPeriodMinutes, DataNow(), .oTradePeriodPC.MakeTradeDate(DataNow))
                     .lNumRecsRequested = .oTradePeriodPC.NumTradeBarsBetween(.dStartDate, .dEndDate) + 1
                 Else
                     ' Non-time-based periods count bars on the base period's trade calendar.
-                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuInitialTimeZone, Nothing)
-                    .dEndDate = IIf(nBasePeriodicity = enuPeriodicity.enuPeriodMinute, DataNow(), oTradePeriod.MakeTradeDate(DataNow))
+                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZInvalid, Nothing)
+                    .dEndDate = IIf(nBasePeriodicity = enuPeriodicity.enuPeriodMinutes, DataNow(), oTradePeriod.MakeTradeDate(DataNow))
                     .lNumRecsRequested = oTradePeriod.NumTradeBarsBetween(.dStartDate, .dEndDate) + 1
                 End If
                 ' The period is marked pending before the request goes out, so a wait loop sees
@@ -305,10 +305,10 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                               New System.Diagnostics.StackTrace().ToString)
                 End If
 
-                eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuEventPriority_None, enuSymbolTestPriority.enuSTP_Low, enuSymbolTestPriority.enuSTP_PriorityResearchVoyeur)
+                eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuPriorityNone, enuSymbolTestPriority.enuPriorityBulk, enuSymbolTestPriority.enuPriorityChart)
 
-                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuCmdRequestAddDataItem, Me, nBasePeriodicity, nBaseCompression, maryPCS(nIndex).dStartDate, maryPCS(nIndex).dEndDate,
-                                                          maryPCS(nIndex).lNumRecsRequested, eSTP, enuProcessRequire.enuPR_Request, False, False)
+                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuRequestData, Me, nBasePeriodicity, nBaseCompression, maryPCS(nIndex).dStartDate, maryPCS(nIndex).dEndDate,
+                                                          maryPCS(nIndex).lNumRecsRequested, eSTP, enuProcessRequire.None, False, False)
 
             End If
 
@@ -411,8 +411,8 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
             With maryPCS(nIndex)
 
                 ' Periods without a base are fetched as 1-minute bars.
-                If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodNone Then
-                    nBasePeriodicity = enuPeriodicity.enuPeriodMinute
+                If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                    nBasePeriodicity = enuPeriodicity.enuPeriodMinutes
                     nBaseCompression = 1
                 Else
                     nBasePeriodicity = .oPeriod.BasePeriodicity
@@ -426,13 +426,13 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 If .oPeriod.TimeBased Then
                     oTradePeriod = .oTradePeriodPC
                 Else
-                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuInitialTimeZone, Nothing)
+                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZInvalid, Nothing)
                 End If
 
                 ' dBase is the request end. Minute bases and overnight sessions use now plus 15
                 ' minutes instead of a trade date. A stored start after dBase means nothing is
                 ' missing.
-                dBase = IIf(nBasePeriodicity = enuPeriodicity.enuPeriodMinute OrElse .oTradePeriodPC.HasOvernightSessions, dStart.AddMinutes(15), oTradePeriod.MakeTradeDate(dStart))    'had issue at HK close with 16:00 vs. open 1 day in future
+                dBase = IIf(nBasePeriodicity = enuPeriodicity.enuPeriodMinutes OrElse .oTradePeriodPC.HasOvernightSessions, dStart.AddMinutes(15), oTradePeriod.MakeTradeDate(dStart))    'had issue at HK close with 16:00 vs. open 1 day in future
 
                 ' An empty series always requests MinRecs bars back from now.
                 If .oDP.NumRec <= 0 Then
@@ -473,7 +473,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
 
             ' Non-minute bases start one trade bar earlier than computed; minute requests keep the
             ' exact start.
-            If nBasePeriodicity <> enuPeriodicity.enuPeriodMinute Then
+            If nBasePeriodicity <> enuPeriodicity.enuPeriodMinutes Then
                 dStartDTTM = oTradePeriod.PrevTradeDate(dStartDTTM)
             End If
 
@@ -496,10 +496,10 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                              New System.Diagnostics.StackTrace().ToString)
                 End If
 
-                eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuEventPriority_None, enuSymbolTestPriority.enuSTP_Low, enuSymbolTestPriority.enuSTP_PriorityResearchVoyeur)
+                eSTP = IIf((HasUIReferences = False) And mnEventsPriority = enuEventPriority.enuPriorityNone, enuSymbolTestPriority.enuPriorityBulk, enuSymbolTestPriority.enuPriorityChart)
 
-                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuCmdRequestAddDataItem, Me, nBasePeriodicity, nBaseCompression, maryPCS(nIndex).dStartDate, maryPCS(nIndex).dEndDate,
-                                                          maryPCS(nIndex).lNumRecsRequested, eSTP, enuProcessRequire.enuPR_Request, False, False)
+                goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuRequestData, Me, nBasePeriodicity, nBaseCompression, maryPCS(nIndex).dStartDate, maryPCS(nIndex).dEndDate,
+                                                          maryPCS(nIndex).lNumRecsRequested, eSTP, enuProcessRequire.None, False, False)
 
             End If
 
@@ -573,7 +573,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 nLabel = 3
                 'if always false for EA we don't get logs for no data on missing strats
                 'setup process sends a dataobject with logs to est1 
-                If goGlobals.Mode <> enuMode.enuModeGateway Then 'For EA we don't want to display this for each aggregation 
+                If goGlobals.Mode <> enuMode.REMOTE_MODE Then 'For EA we don't want to display this for each aggregation 
                     goProcess.ProcessMajor = TL("%1: Loading data for %2...", msSymbol, .oPeriod.DescriptionTL)
                 End If
 
@@ -615,14 +615,14 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
         Try
 
             ' Symbol fields are filled from the daily series only in Fake profile mode.
-            If goWorld.ProfileMode <> enuProfileMode.enuProfileMode_Fake Then Exit Sub
+            If goWorld.ProfileMode <> enuProfileMode.enuInvalid Then Exit Sub
 
             'get the data above the base dp
-            oBackAdjDP = DPObject(enuPeriodicity.enuPeriodDay, 1)
+            oBackAdjDP = DPObject(enuPeriodicity.enuPeriodDaily, 1)
             If oBackAdjDP Is Nothing Then Exit Sub
 
             ' If there is no daily bar for today's trade date, the symbol is left unchanged.
-            dTradeDate = TP(enuPeriodicity.enuPeriodDay, 1).MakeTradeDate(goGlobals.OT_Now)
+            dTradeDate = TP(enuPeriodicity.enuPeriodDaily, 1).MakeTradeDate(goGlobals.OT_Now)
             nAdjIndex = oBackAdjDP.FindRecordByDate(dTradeDate)
             If nAdjIndex >= 0 Then
                 oSymbol.Initialize(msSymbol, msCountry, msExchange, mnSymbolType, "CRTData.UpdateSymbolPriceData")
@@ -636,8 +636,8 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 ' Previous close needs an earlier bar and is written only to fields the symbol
                 ' defines.
                 If nAdjIndex > 0 Then
-                    If oSymbol.FieldExists("RT_PREVCLOSE", enuFieldType.enuFT_Double) Then oSymbol.SetDouble("RT_PREVCLOSE", oBackAdjDP.Close(nAdjIndex - 1))
-                    If oSymbol.FieldExists("PREVCLOSE", enuFieldType.enuFT_Double) Then oSymbol.SetDouble("PREVCLOSE", oBackAdjDP.Close(nAdjIndex - 1))
+                    If oSymbol.FieldExists("RT_PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then oSymbol.SetDouble("RT_PREVCLOSE", oBackAdjDP.Close(nAdjIndex - 1))
+                    If oSymbol.FieldExists("PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then oSymbol.SetDouble("PREVCLOSE", oBackAdjDP.Close(nAdjIndex - 1))
                 End If
                 oSymbol.EndUpdate()
 
@@ -665,7 +665,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
         ' An unknown period gets a fallback with a 1-day base so calendar adjustment still works.
         oPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
         If oPeriod Is Nothing Then
-            oPeriod = New CPeriod(nPeriodicity, nCompression, enuPeriodicity.enuPeriodDay, 1, "")    'for calendar adjust
+            oPeriod = New CPeriod(nPeriodicity, nCompression, enuPeriodicity.enuPeriodDaily, 1, "")    'for calendar adjust
         End If
 
         Return PCRecord(oPeriod)

@@ -80,12 +80,12 @@ Partial Public Class CRTData
             ' A Frequency base builds its trade period from 1-minute data; a calculated time-based
             ' period uses its base for both pairs; all others use period and base. The
             ' all-sessions exchange is used only for periods below DayEOD.
-            If .oPeriod.BasePeriodicity = enuPeriodicity.Frequency Then
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.Minute, 1, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+            If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             ElseIf oPeriod.Calculated AndAlso oPeriod.TimeBased Then
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.BasePeriodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             Else
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             End If
         End With
         PCRecord = nRetIdx
@@ -135,10 +135,10 @@ Partial Public Class CRTData
             oSym.Initialize(msSymbol, msCountry, msExchange, mnSymbolType, "CRTData.InitializeDP")
 
             ' Only these types take a tick size; all others pass 0.
-            If (mnSymbolType = enuSymbolType.stOption Or _
-                mnSymbolType = enuSymbolType.stFuture Or _
-                mnSymbolType = enuSymbolType.stOptionView Or _
-                mnSymbolType = enuSymbolType.stFutureView) Then
+            If (mnSymbolType = enuSymbolType.enuSymbolTypeOption Or _
+                mnSymbolType = enuSymbolType.enuSymbolTypeFuture Or _
+                mnSymbolType = enuSymbolType.enuSymbolTypeOption Or _
+                mnSymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                 fTickSize = oSym.TickSize
             End If
 
@@ -156,8 +156,8 @@ Partial Public Class CRTData
 
             ' COT and seasonality data load only for plain futures and options, not their view
             ' types.
-            If mnSymbolType = enuSymbolType.stFuture Or _
-                mnSymbolType = enuSymbolType.stOption Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeFuture Or _
+                mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
 
                 oCOT = goCOTData.Item(oSym.Commodity, True)
                 oSeasonality = goSeasonality.Item(oSym.Commodity, True)
@@ -170,12 +170,12 @@ Partial Public Class CRTData
 
             ' This choice of exchange and trade period matches PCRecord and must stay in step with
             ' it.
-            If oPeriod.BasePeriodicity = enuPeriodicity.Frequency Then
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.Minute, 1, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+            If oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             ElseIf oPeriod.Calculated AndAlso oPeriod.TimeBased Then
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.BasePeriodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             Else
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.DayEOD, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.Symbol, 0, enuPeriodicity.None, False, Nothing)
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             End If
 
             oDP.Initialize(msSymbol, msCountry, msExchange, mnSymbolType, fTickSize, oPeriod, tp, oDPMgr, oCOT, oSeasonality, True)
@@ -234,7 +234,7 @@ Partial Public Class CRTData
 
         Try
             If nErrCode = enuErrorCode.IntraDayDataUnavailableForSpecifiedTimeRange Or _
-                nErrCode = enuErrorCode.SymbolNotFound Then
+                nErrCode = enuErrorCode.enuErrorInvalidSymbol Then
 
                 mbBadSymbol = True
 
@@ -385,7 +385,7 @@ Partial Public Class CRTData
 
             For nIdx = 0 To mnPCCount - 1
                 ' Periods with a Frequency base are never updated from historical bars here.
-                If maryPCS(nIdx).oPeriod.BasePeriodicity <> enuPeriodicity.Frequency Then
+                If maryPCS(nIdx).oPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodTicks Then
                     nBasePeriodicity = maryPCS(nIdx).oPeriod.BasePeriodicity
                     nBaseCompression = maryPCS(nIdx).oPeriod.BaseCompression
 
@@ -451,7 +451,7 @@ Partial Public Class CRTData
 
                         ' Net change is computed only when a 1-compression DayEOD period is
                         ' loaded.
-                        If PCRecordIndex(enuPeriodicity.DayEOD, 1) >= 0 Then
+                        If PCRecordIndex(enuPeriodicity.enuPeriodDaily, 1) >= 0 Then
                             CUtility.CalculateNetChange(GetNetChangeDP, -1, mfFieldNet, mfFieldNetPct)
                         End If
 
@@ -500,15 +500,15 @@ Partial Public Class CRTData
             sTracer = Now.ToString & " - Bad tick received for "
 
             Select Case nField
-                Case enuField.OpenPrice
+                Case enuField.enuFieldOpen
                     sTracer &= "Open - "
-                Case enuField.HighPrice
+                Case enuField.enuFieldHigh
                     sTracer &= "High - "
-                Case enuField.LowPrice
+                Case enuField.enuFieldLow
                     sTracer &= "Low - "
-                Case enuField.LastPrice
+                Case enuField.enuFieldLast
                     sTracer &= "Last Price - "
-                Case enuField.ClosePrice
+                Case enuField.enuFieldClose
                     sTracer &= "Close Price - "
                 Case Else
                     sTracer &= "Unknown {" & nField.ToString & "} - "

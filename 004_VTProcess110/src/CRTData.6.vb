@@ -32,68 +32,68 @@ Partial Public Class CRTData
 
         For n = 0 To nNumFields - 1
             Select Case narrFields(n)
-                Case enuField.Open                                  'Open
+                Case enuField.enuFieldOpen                                  'Open
                     mfFieldOpen = AdjustPrice(varrValues(n), True)
                     nDataChanged = nDataChanged Or 1
-                Case enuField.High                                  'High
+                Case enuField.enuFieldHigh                                  'High
                     mfFieldHigh = AdjustPrice(varrValues(n), True)
                     nDataChanged = nDataChanged Or 2
-                Case enuField.Low                                   'Low
+                Case enuField.enuFieldLow                                   'Low
                     mfFieldLow = AdjustPrice(varrValues(n), True)
                     nDataChanged = nDataChanged Or 4
-                Case enuField.Close                                 'Close
+                Case enuField.enuFieldClose                                 'Close
                     ' Close is stored as received, without AdjustPrice, unlike Open, High and Low.
                     mfFieldClose = varrValues(n)
                     nDataChanged = nDataChanged Or 4194304
-                Case enuField.Last                                  'Last
+                Case enuField.enuFieldLast                                  'Last
                     ' The previous Last is kept so the bad-tick check has a reference price.
                     fSavedClose = mfFieldLast
                     mfFieldLast = AdjustPrice(varrValues(n), True)
                     bHaveTrade = True
-                Case enuField.PrevClose                             'Previous Close
+                Case enuField.enuFieldPrevClose                             'Previous Close
                     mfFieldPrevClose = AdjustPrice(varrValues(n), True)
-                Case enuField.Bid                                   'Bid
+                Case enuField.enuFieldBid                                   'Bid
                     mfFieldBid = AdjustPrice(varrValues(n), True)
                     mdLastQuoteAt = Now()
-                Case enuField.Ask                                   'Ask
+                Case enuField.enuFieldAsk                                   'Ask
                     mfFieldAsk = AdjustPrice(varrValues(n), True)
                     mdLastQuoteAt = Now()
-                Case enuField.Field52WeekHigh                       '52WeekHigh
+                Case enuField.enuField52WeekHigh                       '52WeekHigh
                     ' Passing False means these fields never trigger computing the modifier. They
                     ' are scaled only if it is already set.
                     mfField52WeekHigh = AdjustPrice(varrValues(n), False)
-                Case enuField.Field52WeekLow                        '52WeekLow
+                Case enuField.enuField52WeekLow                        '52WeekLow
                     mfField52WeekLow = AdjustPrice(varrValues(n), False)
-                Case enuField.Net                                   'Net
+                Case enuField.enuFieldNet                                   'Net
                     mfFieldNet = AdjustPrice(varrValues(n), False)
-                Case enuField.NetPct                                'Net%
+                Case enuField.enuFieldNetPct                                'Net%
                     mfFieldNetPct = varrValues(n)
-                Case enuField.Volume                                'Volume
+                Case enuField.enuFieldVolume                                'Volume
                     mfFieldVolume = varrValues(n)
                     nDataChanged = nDataChanged Or 128
-                Case enuField.Interest                              'OpenInterest
+                Case enuField.enuFieldOpenInt                              'OpenInterest
                     mfFieldOpenInt = varrValues(n)
-                Case enuField.TradeSize                             'TradeSize
+                Case enuField.enuFieldTradeSize                             'TradeSize
                     mfFieldTradeSize = varrValues(n)
                     ' bValidTrade is only set when the TradeSize field is present, so a message
                     ' without a trade size never adds a tick, even with Last and TradeTime.
                     bValidTrade = (mnSymbolType <> enuSymbolType.enuSymbolTypeIndex) Or (mfFieldTradeSize > 0)  'This is only needed for
                     'indices which are currently flagged to have volume data... most of the time these do not have volume data, so just discard a
                     'zero volume data trade
-                Case enuField.BidSize                               'BidSize
+                Case enuField.enuFieldBidSize                               'BidSize
                     mfFieldBidSize = varrValues(n)
-                Case enuField.AskSize                               'AskSize
+                Case enuField.enuFieldAskSize                               'AskSize
                     mfFieldAskSize = varrValues(n)
-                Case enuField.BidExchange                           'BidExchange
+                Case enuField.enuFieldBidExchange                           'BidExchange
                     msFieldBidExchange = varrValues(n)
-                Case enuField.AskExchange                           'AskExchange
+                Case enuField.enuFieldAskExchange                           'AskExchange
                     msFieldAskExchange = varrValues(n)
-                Case enuField.TradeTime                             'Last Trade Time
+                Case enuField.enuFieldTradeTime                             'Last Trade Time
                     mdFieldTradeTime = varrValues(n)
                     bHaveTradeData = True
-                Case enuField.BidIndicator 'Bid Indicator
+                Case enuField.enuFieldBidIndicator 'Bid Indicator
                     msFieldBidIndicator = varrValues(n)
-                Case enuField.LastDifferentiator
+                Case enuField.enuFieldExLast
             End Select
         Next
 
@@ -114,7 +114,7 @@ Partial Public Class CRTData
                 ' The check runs only when tracing, and only when an earlier nonzero Last exists
                 ' to compare against.
                 If fSavedClose <> 0 Then
-                    IsBadTick(mdFieldTradeTime, mfFieldLast, fSavedClose, enuField.Last)
+                    IsBadTick(mdFieldTradeTime, mfFieldLast, fSavedClose, enuField.enuFieldLast)
                 End If
             End If
 
@@ -122,7 +122,7 @@ Partial Public Class CRTData
 
         End If
 
-        If Not mnSymbolType = enuSymbolType.enuSymbolTypeOmniBST Then
+        If Not mnSymbolType = enuSymbolType.enuOmniScan Then
             If Not (goGlobals.OmniDataFeedSelected) Then
                 ' These are exact equality tests on the whole bit set, not bit tests. A message
                 ' that changes, say, only High (2), or volume together with a partial bar, does
@@ -192,7 +192,7 @@ Partial Public Class CRTData
                 SyncLock mcolNotify
                     For Each notifyVal In mcolNotify
                         If Not notifyVal Is Nothing Then
-                            notifyVal.NotifyChange(Me, enuDataChangedType.DataLoadDone, 0, 0)
+                            notifyVal.NotifyChange(Me, enuDataChangedType.enuRTData_StatusChanged, 0, 0)
                         End If
                     Next
                 End SyncLock
@@ -203,7 +203,7 @@ Partial Public Class CRTData
                 SyncLock mcolNotify
                     For Each notifyVal In mcolNotify
                         If Not notifyVal Is Nothing Then
-                            notifyVal.NotifyChange(Me, enuDataChangedType.DataLoadIsPending, .oPeriod.Periodicity, .oPeriod.Compression)
+                            notifyVal.NotifyChange(Me, enuDataChangedType.enuRTData_StatusChangedPC, .oPeriod.Periodicity, .oPeriod.Compression)
                         End If
                     Next
                 End SyncLock
@@ -213,7 +213,7 @@ Partial Public Class CRTData
                 SyncLock mcolNotify
                     For Each notifyVal In mcolNotify
                         If Not notifyVal Is Nothing Then
-                            notifyVal.NotifyChange(Me, enuDataChangedType.DPChange, .oPeriod.Periodicity, .oPeriod.Compression)
+                            notifyVal.NotifyChange(Me, enuDataChangedType.enuRTData_DPChanged, .oPeriod.Periodicity, .oPeriod.Compression)
                         End If
                     Next
                 End SyncLock
@@ -253,8 +253,8 @@ Partial Public Class CRTData
                 .afVolume(.nTicks) = mfFieldTradeSize
                 ' OmniBST volume counts only on tick charts. Other periods get 0, and a tick with
                 ' no size counts as 1 so every tick is seen.
-                If mnSymbolType = enuSymbolType.enuSymbolTypeOmniBST Then
-                    If .oPeriod.Periodicity <> enuPeriodicity.enuPeriodicityTick Then
+                If mnSymbolType = enuSymbolType.enuOmniScan Then
+                    If .oPeriod.Periodicity <> enuPeriodicity.enuPeriodTicks Then
                         .afVolume(.nTicks) = 0
                     Else
                         If .afVolume(.nTicks) = 0 Then
@@ -271,7 +271,7 @@ Partial Public Class CRTData
         ' here.
         If Not mnDataStatus = enuDataStatus.enuRealTime Then
             If Not goDataServer.EOD Then
-                If mdFieldTradeTime > goTradePeriodMgr.MakeTradeDate(msCountry, msExchange, goGlobals.OT_Now, enuPeriodicity.enuPeriodicityTick, 1) Then
+                If mdFieldTradeTime > goTradePeriodMgr.MakeTradeDate(msCountry, msExchange, goGlobals.OT_Now, enuPeriodicity.enuPeriodTicks, 1) Then
                     ' Example: a trade at 10:00 seen at 10:09 is real-time. Seen at 10:10 or later
                     ' it is delayed.
                     mnDataStatus = IIf(goGlobals.OT_Now < mdFieldTradeTime.AddMinutes(10), enuDataStatus.enuRealTime, enuDataStatus.enuDelayed)
@@ -352,9 +352,9 @@ Partial Public Class CRTData
         If String.Compare(msDataSource, "OmniData", True) = 0 Then
             ' For OmniData above one minute, the record count becomes the number of one-minute
             ' trade bars from dStartDate to now, not the number of bars in the requested period.
-            If nPeriodicity > enuPeriodicity.enuPeriodicityMin Then
+            If nPeriodicity > enuPeriodicity.enuPeriodMinutes Then
                 Dim tpTP As INSTradePeriodPC
-                tpTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodicityMin, 1, enuNSTimeZone.enuTZNone, Nothing)
+                tpTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, Nothing)
                 nNumRecsToLoad = tpTP.NumTradeBarsBetween(dStartDate, goGlobals.OT_Now)
             End If
         End If
@@ -363,7 +363,7 @@ Partial Public Class CRTData
             If bDoIt Then
                 goProcess.ProcessMajor = TL("%1: Loading Data...", msSymbol)
             End If
-            enuMode = enuProfileMode.enuProfileModeIntraday
+            enuMode = enuProfileMode.enuRT
 
             ' Only non-time-based periods reuse bars already in the DP. Time-based periods always
             ' load from storage.
@@ -442,7 +442,7 @@ Partial Public Class CRTData
                 End If
 
                 If (nRecords > 0) Then
-                    oDP.AddBarsToDP(nRecords, afOpen, afHigh, afLow, afClose, afVolume, arydDate, afOpenInt, (mnSymbolType <> enuSymbolType.enuSymbolTypeOmniBST), False)
+                    oDP.AddBarsToDP(nRecords, afOpen, afHigh, afLow, afClose, afVolume, arydDate, afOpenInt, (mnSymbolType <> enuSymbolType.enuOmniScan), False)
                 End If
             End If
 
@@ -567,7 +567,7 @@ Partial Public Class CRTData
                 oStockData.Dispose()
             End Try
         Else
-            oTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodicityMin, 1, enuNSTimeZone.enuTZNone, Nothing)
+            oTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, Nothing)
             Return oTP.PriceModifier
         End If
 

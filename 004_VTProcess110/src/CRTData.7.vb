@@ -81,7 +81,7 @@ Partial Public Class CRTData
         'An overnight session does not affect the date of the first bar of a 1d/30min chart, 
         'The session is registered by the trading session and the data source close price
         Dim dNewDate As DateTime
-        If Not (IsIntradayPeriodicity(.oPeriod.BasePeriodicity)) AndAlso (mnSymbolType <> enuSymbolType.Forex) Then
+        If Not (IsIntradayPeriodicity(.oPeriod.BasePeriodicity)) AndAlso (mnSymbolType <> enuSymbolType.enuSymbolTypeForex) Then
           If .oTradePeriodPC.HasOvernightSessions Then
             ' 23 * 60 + 59 = 1439 minutes moves the bar to 23:59 of its own day, so the
             ' overnight-session adjustment sees the end of the calendar day rather than the bar's
@@ -104,7 +104,7 @@ Partial Public Class CRTData
       End If
 
       nNumAdded = .oDP.AddBarsToDP(nNumRecs, afOpen, afHigh, afLow, afClose, afVolume, adDateTime, _
-                                  afOpenInt, mnSymbolType <> enuSymbolType.Forex, False)
+                                  afOpenInt, mnSymbolType <> enuSymbolType.enuSymbolTypeForex, False)
 
       If DateTime.Compare(dMaxDate, DateTime.MaxValue) <> 0 Then
         Dim nDateIndex As Integer
@@ -130,7 +130,7 @@ Partial Public Class CRTData
     Dim objLS As ZenveLor.INSLoadSave
 
     'Don't save 1mcash
-    If mnSymbolType = enuSymbolType.Cash Then Exit Sub
+    If mnSymbolType = enuSymbolType.enuCashEq Then Exit Sub
 
 
     Dim nMaxBars = nNumBars
@@ -142,7 +142,7 @@ Partial Public Class CRTData
     If Not objLS Is Nothing And oDP.NumRec > 0 Then
       If Not objLS.ReadOnly Then
         objLS.SaveData(msSymbol, msCountry, oDP.TradePeriodPC.Exchange, mnSymbolType, msSymbol, _
-                         msDataPath, enuProfileMode.Indicator, nPeriodicity, nCompression, False, _
+                         msDataPath, enuProfileMode.enuEOD, nPeriodicity, nCompression, False, _
                          oDP.NumRec, oDP.ArrDate, oDP.ArrOpen, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, _
                          oDP.ArrVolume, oDP.ArrOpenInt, nMaxBars, dStartDateRequested)
       End If
@@ -162,15 +162,15 @@ Partial Public Class CRTData
     With maryPCS(nIndex)
       'If we are creating 1m or tick real-time data from scratch, use Tick or 1m as our base
       'If we are trying to calculate this from tick or 1m data, use 1 second or 1 minute as our base
-      If .oPeriod.BasePeriodicity = enuPeriodicity.Undefined Then
-        nSavedPeriodicity = enuPeriodicity.Intraday
+      If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+        nSavedPeriodicity = enuPeriodicity.enuPeriodMinutes
         nCompression = 1
       Else
         nSavedPeriodicity = .oPeriod.BasePeriodicity
         nCompression = .oPeriod.BaseCompression
       End If
 
-      If .oPeriod.Calculated AndAlso .oPeriod.BasePeriodicity <> enuPeriodicity.Undefined Then
+      If .oPeriod.Calculated AndAlso .oPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodInvalid Then
         nBasePCInfo = PCRecordIndex(nSavedPeriodicity, nCompression)
         ' Without a base record this exits before loading, creating a DP or notifying, so
         ' InitialDataLoaded keeps its earlier value.
@@ -182,7 +182,7 @@ Partial Public Class CRTData
           oBasePeriodPC = maryPCS(nIndex).oTradePeriodPC
           nMinRecs = maryPCS(nIndex).MinRecs
         Else
-          oBasePeriodPC = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nSavedPeriodicity, nCompression, enuNSTimeZone.Exchange, Nothing)
+          oBasePeriodPC = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nSavedPeriodicity, nCompression, enuNSTimeZone.enuTZInvalid, Nothing)
           nMinRecs = maryPCS(nIndex).MinRecs
         End If
       End If
@@ -197,7 +197,7 @@ Partial Public Class CRTData
       dStartDateRequested = oBasePeriodPC.DateBarsAfter(dEndDateRequested, -nMinRecs)
 
       'Only load data if our base is not the Tick or real-time
-      If .oPeriod.BasePeriodicity <> enuPeriodicity.Undefined Then
+      If .oPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodInvalid Then
         LoadRTData(nSavedPeriodicity, nCompression, dStartDateRequested, .MinRecs, .oDP, _
                      .oTradePeriodPC.Exchange, bLoadFromLowerTimeframes, bDataDelayed, _
                      .dLastSaved, .dStartDateRequested)
@@ -225,7 +225,7 @@ Partial Public Class CRTData
       End If
 
       ' Currencies never wait for a download.
-      If mnSymbolType = enuSymbolType.Currencies Then
+      If mnSymbolType = enuSymbolType.enuSymbolTypeForex Then
         .DataLoadIsPending = False
       ElseIf .oDP.NumRec <= 0 Then
         .DataLoadIsPending = True
@@ -249,7 +249,7 @@ Partial Public Class CRTData
         Dim dTemp As DateTime
         ' Cutoff for the pending test is 15 minutes past now for intraday data, otherwise the
         ' trade date of now.
-        dTemp = TIIf(nSavedPeriodicity = enuPeriodicity.Intraday, dEndDateRequested.AddMinutes(15), oBasePeriodPC.MakeTradeDate(dEndDateRequested))
+        dTemp = TIIf(nSavedPeriodicity = enuPeriodicity.enuPeriodMinutes, dEndDateRequested.AddMinutes(15), oBasePeriodPC.MakeTradeDate(dEndDateRequested))
 
         'Adjust the start date so that we can saved the most recent data plus a couple of days to compensate for missing data
 
@@ -347,7 +347,7 @@ Partial Public Class CRTData
     ' data.
     If oDPD.NumRec > 0 Then
       oDPW.AddBarsToDP(oDPD.NumRec, oDPD.ArrOpen, oDPD.ArrHigh, oDPD.ArrLow, oDPD.ArrClose, _
-                       oDPD.ArrVolume, oDPD.ArrDate, oDPD.ArrOpenInt, mnSymbolType <> enuSymbolType.Forex, False)
+                       oDPD.ArrVolume, oDPD.ArrDate, oDPD.ArrOpenInt, mnSymbolType <> enuSymbolType.enuSymbolTypeForex, False)
       oDPW.SetSeasonalityData(oDPD.SeasonalityData)
       oDPW.SetCOTCmdtyData(oDPD.COTCmdtyData)
       oDPW.OptionData = oDPD.OptionData
@@ -362,7 +362,7 @@ Partial Public Class CRTData
 
     ' Each leg's weekly DP is filled from that leg's daily data and the two are then combined.
     ' Non-spread DPs are left untouched.
-    If oDpD.SymbolType = enuSymbolType.Spreads OrElse oDpD.SymbolType = enuSymbolType.CommoditySpreads Then
+    If oDpD.SymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse oDpD.SymbolType = enuSymbolType.enuSymbolTypeFutureSpread Then
       oDP1 = oDpD.PairDP1
       oRT = goDataServer.GetReference(oDP1.Symbol, oDP1.Country, oDP1.Exchange, oDP1.SymbolType, Nothing)
       oDPW1 = oRT.DPObject(oDPW.Periodicity, oDPW.Compression)
@@ -395,10 +395,10 @@ Partial Public Class CRTData
     Dim nRecnum As Integer
 
     'Sets this week's data from the daily data that is loaded
-    nRecnum = PCRecord(enuPeriodicity.Daily, 1)
+    nRecnum = PCRecord(enuPeriodicity.enuPeriodDaily, 1)
     oDpD = maryPCS(nRecnum).oDP
 
-    If oDpD.SymbolType = enuSymbolType.Spreads OrElse oDpD.SymbolType = enuSymbolType.CommoditySpreads Then
+    If oDpD.SymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse oDpD.SymbolType = enuSymbolType.enuSymbolTypeFutureSpread Then
       SetWeeklySpreadDp(oDpD, oDPW)
     Else
       SetWeeklyDPFromLoadOTData(oDpD, oDPW)
@@ -410,7 +410,7 @@ Partial Public Class CRTData
 
     Dim nRecnum As Integer, oDPW As VTVotingEngine110.CDP
 
-    nRecnum = PCRecord(enuPeriodicity.Weekly, 1)
+    nRecnum = PCRecord(enuPeriodicity.enuPeriodWeekly, 1)
     oDPW = maryPCS(nRecnum).oDP
 
     SetWeeklyDPFromLoadOTData(oDPD, oDPW)
@@ -479,7 +479,7 @@ Partial Public Class CRTData
     nDailyStartPCRec = 0    'This is the index of the bar we are currently updating based upon new daily bars
     For nRecnum = nDailyStartPCRec To mnPCCount - 1
       With maryPCS(nRecnum)
-        If (Not .oPeriod.TimeBased) AndAlso .oPeriod.BasePeriodicity <> enuPeriodicity.Undefined Then
+        If (Not .oPeriod.TimeBased) AndAlso .oPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodInvalid Then
           Dim nBaseRecord As Integer = PCRecordIndex(.oPeriod.BasePeriodicity, .oPeriod.BaseCompression)
 
           If nBaseRecord >= 0 Then
@@ -519,7 +519,7 @@ Partial Public Class CRTData
             End If
 
             'We'll notify of a DP update if we either updated the bar or made a new bar
-            If (bUpdateDaily And ((.oPeriod.Periodicity = enuPeriodicity.Daily) Or (.oPeriod.Periodicity = enuPeriodicity.Weekly))) Then
+            If (bUpdateDaily And ((.oPeriod.Periodicity = enuPeriodicity.enuPeriodDaily) Or (.oPeriod.Periodicity = enuPeriodicity.enuPeriodWeekly))) Then
               bNewPriorBar = UpdateDailyBar(nRecnum, nDailyFields)
               ' For daily and weekly records, a failed tick update counts as no change when the
               ' daily bar update did not complete a prior bar.
@@ -592,7 +592,7 @@ Partial Public Class CRTData
     For nRecnum = 0 To mnPCCount - 1
       oPCS = maryPCS(nRecnum)
       With oPCS
-        If Not (.oDP Is Nothing) AndAlso .oPeriod.Periodicity = enuPeriodicity.Daily Then
+        If Not (.oDP Is Nothing) AndAlso .oPeriod.Periodicity = enuPeriodicity.enuPeriodDaily Then
           oDP = .oDP
           Exit For
         End If
@@ -638,7 +638,7 @@ Partial Public Class CRTData
           ' Minimum seconds between forming-bar notices is a third of an intraday bar: 15-minute
           ' bars give 15 * 60 / 3 = 300 seconds. Every other periodicity uses 1800 seconds.
           ' Timer() and fLastUpdated are both seconds since midnight.
-          fTicksWithinTimeFrame = IIf(.oPeriod.Periodicity = enuPeriodicity.Intraday, (.oPeriod.Compression * 60) / 3, 1800)
+          fTicksWithinTimeFrame = IIf(.oPeriod.Periodicity = enuPeriodicity.enuPeriodMinutes, (.oPeriod.Compression * 60) / 3, 1800)
           MustNotifyFormingBars = ((Timer() - .fLastUpdated) >= fTicksWithinTimeFrame)
         End If
       End With

@@ -41,7 +41,7 @@ Partial Public Class CRTData
         lProfit = New CProfitData
 
         ' For INDIs, we will set Pricemodifier based on typical price for the current symbol
-        If nSymbolType = enuSymbolType.INDI Then
+        If nSymbolType = enuSymbolType.enuSymbolTypeIndex Then
             If oDP.NumRec > 0 Then
                 ' For INDI symbols the modifier comes from the symbol's typical price and the last
                 ' bar's close.
@@ -243,7 +243,7 @@ Partial Public Class CRTData
         nLastIndex = maryPCS(nIndex).oDP.NumRec
         If nLastIndex <= 0 Then Return False
 
-        If mnSymbolType = enuSymbolType.INDEX Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeIndex Then
             ' Index symbols must report volume before their bar is touched.
             If mfFieldVolume = 0 Then
                 Return False
@@ -276,14 +276,14 @@ Partial Public Class CRTData
             ' High/low/close are converted to double before making the comparison
             If Math.Round(sngHigh, 6) = Math.Round(mfFieldHigh, 6) And _
                     Math.Round(sngLow, 6) = Math.Round(mfFieldLow, 6) And _
-                    (.oPeriod.Periodicity <> enuPeriodicity.intDaily Or _
+                    (.oPeriod.Periodicity <> enuPeriodicity.enuPeriodDaily Or _
                     Math.Round(sngOpen, 6) = Math.Round(mfFieldOpen, 6) And _
                     Math.Round(sngClose, 6) = Math.Round(mfFieldLast, 6) And _
                     Math.Round(mfFieldVolume, 2) = Math.Round(sngVolume, 2)) Then
                 Return False
             End If
 
-            If .oPeriod.Periodicity = enuPeriodicity.intDaily Then
+            If .oPeriod.Periodicity = enuPeriodicity.enuPeriodDaily Then
                 ' Daily bars take each field named in the mask as it stands: 1 open, 2 high, 4
                 ' low, 4194304 close, 128 volume.
                 If (nFieldsMask And 1) <> 0 Then sngOpen = mfFieldOpen
@@ -361,7 +361,7 @@ Partial Public Class CRTData
 
             ' Sectors and pair-trader symbols load each member, then rebuild the composite for
             ' every period, but only if at least one member finished loading.
-            If mnSymbolType = enuSymbolType.SECTOR OrElse mbPairTrader Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeGroup OrElse mbPairTrader Then
                 goProcess.ProcessIsDone = False
 
                 Dim sec As CSymbol
@@ -409,7 +409,7 @@ Partial Public Class CRTData
 
                 ' True unless a profile exists and is in Letter mode, so listeners get reload
                 ' notices only in Letter mode.
-                bIsPTFile = If(goProfile Is Nothing OrElse goProfile.ProfileMode <> enuProfileMode.Letter, True, _
+                bIsPTFile = If(goProfile Is Nothing OrElse goProfile.ProfileMode <> enuProfileMode.enuInvalid, True, _
                                 False)
 
                 bNeedNotify = False
@@ -419,7 +419,7 @@ Partial Public Class CRTData
                 Next
 
                 ' Reduce any intraday bars that were not compressed during the rollover
-                If goWorld IsNot Nothing AndAlso goWorld.ProfileMode = enuProfileMode.Letter Then
+                If goWorld IsNot Nothing AndAlso goWorld.ProfileMode = enuProfileMode.enuInvalid Then
                     ReduceBars(False, True)
                 End If
 
@@ -518,14 +518,14 @@ Partial Public Class CRTData
                 ' An undefined base uses the period itself. A calculated time-based period uses
                 ' its base for both pairs. Others pair the period with its base. The all-sessions
                 ' exchange is chosen only for bases shorter than daily.
-                If .oPeriod.BasePeriodicity = enuPeriodicity.intUndefined Then
-                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.intDaily), msExchangeAll, msExchange), _
+                If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily), msExchangeAll, msExchange), _
                                                                       .oPeriod.Periodicity, .oPeriod.Compression, 1, 1, 0, 0, -100, False, Nothing)
                 ElseIf .oPeriod.Calculated AndAlso .oPeriod.TimeBased Then
-                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.intDaily), msExchangeAll, msExchange), _
+                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily), msExchangeAll, msExchange), _
                                                                       .oPeriod.BasePeriodicity, .oPeriod.BaseCompression, .oPeriod.BasePeriodicity, .oPeriod.BaseCompression, 0, 0, -100, False, Nothing)
                 Else
-                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.intDaily), msExchangeAll, msExchange), _
+                    .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso (.oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily), msExchangeAll, msExchange), _
                                                                       .oPeriod.Periodicity, .oPeriod.Compression, .oPeriod.BasePeriodicity, .oPeriod.BaseCompression, 0, 0, -100, False, Nothing)
                 End If
                 .oDP = New CDP()
@@ -561,7 +561,7 @@ Partial Public Class CRTData
     Private Sub IOTRTData_SaveData() Implements IOTRTData.SaveData
         Dim bSomethingSaved As Boolean = False
 
-        If mnSymbolType = enuSymbolType.SECTOR Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeGroup Then
             Exit Sub
         End If
 
@@ -642,7 +642,7 @@ Partial Public Class CRTData
         ' Only trade time is served. Any other field returns Date's default value.
         Select Case nField
 
-            Case enuField.RT_FIELDTradeTime
+            Case enuField.enuFieldTradeTime
                 Return (mdFieldTradeTime)
 
         End Select
@@ -654,39 +654,39 @@ Partial Public Class CRTData
         ' Unlisted fields return 0.
         Select Case nField
 
-            Case enuField.RT_FIELDOpen
+            Case enuField.enuFieldOpen
                 Return (mfFieldOpen)
-            Case enuField.RT_FIELDHigh
+            Case enuField.enuFieldHigh
                 Return (mfFieldHigh)
-            Case enuField.RT_FIELDLow
+            Case enuField.enuFieldLow
                 Return (mfFieldLow)
-            Case enuField.RT_FIELDLast
+            Case enuField.enuFieldLast
                 Return (mfFieldLast)
-            Case enuField.RT_FIELDClose
+            Case enuField.enuFieldClose
                 Return (mfFieldClose)
-            Case enuField.RT_FIELDPrevClose
+            Case enuField.enuFieldPrevClose
                 Return (mfFieldPrevClose)
-            Case enuField.RT_FIELDBid
+            Case enuField.enuFieldBid
                 Return (mfFieldBid)
-            Case enuField.RT_FIELDAsk
+            Case enuField.enuFieldAsk
                 Return (mfFieldAsk)
-            Case enuField.RT_FIELDVolume
+            Case enuField.enuFieldVolume
                 Return (mfFieldVolume)
-            Case enuField.RT_FIELDOpenInt
+            Case enuField.enuFieldOpenInt
                 Return (mfFieldOpenInt)
-            Case enuField.RT_FIELDTradeSize
+            Case enuField.enuFieldTradeSize
                 Return (mfFieldTradeSize)
-            Case enuField.RT_FIELDBidSize
+            Case enuField.enuFieldBidSize
                 Return (mfFieldBidSize)
-            Case enuField.RT_FIELDAskSize
+            Case enuField.enuFieldAskSize
                 Return (mfFieldAskSize)
-            Case enuField.RT_FIELD52WeekHigh
+            Case enuField.enuField52WeekHigh
                 Return (mfField52WeekHigh)
-            Case enuField.RT_FIELD52WeekLow
+            Case enuField.enuField52WeekLow
                 Return (mfField52WeekLow)
-            Case enuField.RT_FIELDNet
+            Case enuField.enuFieldNet
                 Return (mfFieldNet)
-            Case enuField.RT_FIELDNetPct
+            Case enuField.enuFieldNetPct
                 Return (mfFieldNetPct)
 
         End Select
@@ -697,11 +697,11 @@ Partial Public Class CRTData
 
         Select Case nField
 
-            Case enuField.RT_FIELDBidExchange
+            Case enuField.enuFieldBidExchange
                 Return (msFieldBidExchange)
-            Case enuField.RT_FIELDAskExchange
+            Case enuField.enuFieldAskExchange
                 Return (msFieldAskExchange)
-            Case enuField.RT_FIELDBidIndicator
+            Case enuField.enuFieldBidIndicator
                 Return (msFieldBidIndicator)
             Case Else
                 Return ("")
@@ -715,49 +715,49 @@ Partial Public Class CRTData
         ' CStr formats with the current culture, so decimal separators and dates vary by locale.
         Select Case nField
 
-            Case enuField.RT_FIELDOpen
+            Case enuField.enuFieldOpen
                 Return (CStr(mfFieldOpen))
-            Case enuField.RT_FIELDHigh
+            Case enuField.enuFieldHigh
                 Return (CStr(mfFieldHigh))
-            Case enuField.RT_FIELDLow
+            Case enuField.enuFieldLow
                 Return (CStr(mfFieldLow))
-            Case enuField.RT_FIELDLast
+            Case enuField.enuFieldLast
                 Return (CStr(mfFieldLast))
-            Case enuField.RT_FIELDClose
+            Case enuField.enuFieldClose
                 Return (CStr(mfFieldClose))
-            Case enuField.RT_FIELDPrevClose
+            Case enuField.enuFieldPrevClose
                 Return (CStr(mfFieldPrevClose))
-            Case enuField.RT_FIELDBid
+            Case enuField.enuFieldBid
                 Return (CStr(mfFieldBid))
-            Case enuField.RT_FIELDAsk
+            Case enuField.enuFieldAsk
                 Return (CStr(mfFieldAsk))
-            Case enuField.RT_FIELDVolume
+            Case enuField.enuFieldVolume
                 Return (CStr(mfFieldVolume))
-            Case enuField.RT_FIELDOpenInt
+            Case enuField.enuFieldOpenInt
                 Return (CStr(mfFieldOpenInt))
-            Case enuField.RT_FIELDTradeSize
+            Case enuField.enuFieldTradeSize
                 Return (CStr(mfFieldTradeSize))
-            Case enuField.RT_FIELDBidSize
+            Case enuField.enuFieldBidSize
                 Return (CStr(mfFieldBidSize))
-            Case enuField.RT_FIELDAskSize
+            Case enuField.enuFieldAskSize
                 Return (CStr(mfFieldAskSize))
-            Case enuField.RT_FIELDBidExchange
+            Case enuField.enuFieldBidExchange
                 Return (msFieldBidExchange)
-            Case enuField.RT_FIELDAskExchange
+            Case enuField.enuFieldAskExchange
                 Return (msFieldAskExchange)
-            Case enuField.RT_FIELDTradeTime
+            Case enuField.enuFieldTradeTime
                 Return (CStr(mdFieldTradeTime))
-            Case enuField.RT_FIELD52WeekHigh
+            Case enuField.enuField52WeekHigh
                 Return (CStr(mfField52WeekHigh))
-            Case enuField.RT_FIELD52WeekLow
+            Case enuField.enuField52WeekLow
                 Return (CStr(mfField52WeekLow))
-            Case enuField.RT_FIELDNet
+            Case enuField.enuFieldNet
                 Return (CStr(mfFieldNet))
-            Case enuField.RT_FIELDNetPct
+            Case enuField.enuFieldNetPct
                 Return (CStr(mfFieldNetPct))
-            Case enuField.RT_FIELDBidIndicator
+            Case enuField.enuFieldBidIndicator
                 Return (msFieldBidIndicator)
-            Case enuField.RT_NoRead
+            Case enuField.enuFieldAll
                 ' no opinion
                 Return ("")
             Case Else

@@ -46,9 +46,9 @@ Implements ZenveLor.IOTDataNotify
             End If
         
             ' Figure out the number of values to plot
-            If (goGlobals.Mode = ZenveLor.enuMode.Lab) Then
+            If (goGlobals.Mode = ZenveLor.enuMode.LAB_MODE) Then
             ' Figure Out the num of Value to Plot based on the date selection of lab mode
-                nRecNum = oDP.FindRecordByDate(goGlobals.LabMarketDate)
+                nRecNum = oDP.FindRecordByDate(goGlobals.OT_Now())
             Else
                 ' Need to get size of current period
                 nRecNum = oDP.NumRec - 1
@@ -180,13 +180,13 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
                     sTemp = IIf(bShort, TL("AEx: "), TL("AskEx: ")) & msFieldAskExchange
                 Case YFieldSymbol
                     ' In Game mode the real symbol, country, exchange and type are not shown.
-                    sTemp = IIf(bShort, TL("Sym: "), TL("Symbol: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.Game, "Game Symbol", msSymbol)
+                    sTemp = IIf(bShort, TL("Sym: "), TL("Symbol: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.GAME_MODE, "Game Symbol", msSymbol)
                 Case YFieldCountry
-                    sTemp = IIf(bShort, TL("Cntr: "), TL("Country: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.Game, "", msCountry)
+                    sTemp = IIf(bShort, TL("Cntr: "), TL("Country: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.GAME_MODE, "", msCountry)
                 Case YFieldExchange
-                    sTemp = IIf(bShort, TL("Ex: "), TL("Exchange: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.Game, "", msExchange)
+                    sTemp = IIf(bShort, TL("Ex: "), TL("Exchange: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.GAME_MODE, "", msExchange)
                 Case YFieldType
-                    sTemp = IIf(bShort, TL("Tp: "), TL("Type: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.Game, "", CSymbol.ConvertSymbolTypeToString(mnSymbolType))
+                    sTemp = IIf(bShort, TL("Tp: "), TL("Type: ")) & IIf(goGlobals.Mode = ZenveLor.enuMode.GAME_MODE, "", CSymbol.ConvertSymbolTypeToString(mnSymbolType))
                 Case YFieldBarEnds
                     sTemp = IIf(bShort, TL("BE: "), TL("BarEnds: ")) & GetTimeTillBarComplete(oDP)
             End Select
@@ -218,7 +218,7 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
         ' Every early exit returns 0 with this timestamp.
         dTimeStamp = #1/1/1970#
         
-        nPC = PCRecord(ZenveLor.enuPeriodicity.Daily, 1)
+        nPC = PCRecord(ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
         oDP = maryPCS(nPC).oDP
        
         If oDP Is Nothing Then
@@ -235,7 +235,7 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
         
         dLastTradeDate = oDP.Date(oDP.NumRec - 1)
         
-        oTP = oDP.TradePeriod(ZenveLor.enuPeriodicity.Daily, 1)
+        oTP = oDP.TradePeriod(ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
         If oTP Is Nothing Then
             GetEODSingle = 0
             Exit Function
@@ -259,25 +259,25 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
         End If
        
         Select Case nFieldID
-            Case ZenveLor.enuField.High
+            Case ZenveLor.enuField.enuFieldHigh
                 GetEODSingle = oDP.High(oDP.NumRec - 1) '2
-            Case ZenveLor.enuField.Low
+            Case ZenveLor.enuField.enuFieldLow
                 GetEODSingle = oDP.Low(oDP.NumRec - 1) '4
-            Case ZenveLor.enuField.Open
+            Case ZenveLor.enuField.enuFieldOpen
                 GetEODSingle = oDP.Open(oDP.NumRec - 1) '1
-            Case ZenveLor.enuField.Last
+            Case ZenveLor.enuField.enuFieldLast
                 GetEODSingle = oDP.Close(oDP.NumRec - 1)  '8
-            Case ZenveLor.enuField.Close
+            Case ZenveLor.enuField.enuFieldClose
                 GetEODSingle = oDP.Close(oDP.NumRec - 1)
-            Case ZenveLor.enuField.PrevClose
+            Case ZenveLor.enuField.enuFieldPrevClose
                 GetEODSingle = oDP.Close(oDP.NumRec - 2) '16
-            Case ZenveLor.enuField.Volume
+            Case ZenveLor.enuField.enuFieldVolume
                 GetEODSingle = oDP.Volume(oDP.NumRec - 1) '128
-            Case ZenveLor.enuField.OpenInt
+            Case ZenveLor.enuField.enuFieldOpenInt
                 GetEODSingle = oDP.OpenInt(oDP.NumRec - 1) '256
-            Case ZenveLor.enuField.Net ' 131072
+            Case ZenveLor.enuField.enuFieldNet ' 131072
                 GetEODSingle = oDP.Close(oDP.NumRec - 1) - oDP.Close(oDP.NumRec - 2)
-            Case ZenveLor.enuField.NetPct ' 262144
+            Case ZenveLor.enuField.enuFieldNetPct ' 262144
                 fPrevClose = oDP.Close(oDP.NumRec - 2)
                 If fPrevClose > 0 Then
                     ' The result is a fraction, not a percent. For example, closes of 105 and 100
@@ -287,19 +287,19 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
                     GetEODSingle = 0
                 End If
             ' Daily bars do not carry these fields, so they always return 0.
-            Case ZenveLor.enuField.High52
+            Case ZenveLor.enuField.enuField52WeekHigh
                 GetEODSingle = 0
-            Case ZenveLor.enuField.Low52
+            Case ZenveLor.enuField.enuField52WeekLow
                 GetEODSingle = 0
-            Case ZenveLor.enuField.Ask
+            Case ZenveLor.enuField.enuFieldAsk
                 GetEODSingle = 0
-            Case ZenveLor.enuField.Bid
+            Case ZenveLor.enuField.enuFieldBid
                 GetEODSingle = 0
-            Case ZenveLor.enuField.BidSize
+            Case ZenveLor.enuField.enuFieldBidSize
                 GetEODSingle = 0
-            Case ZenveLor.enuField.AskSize
+            Case ZenveLor.enuField.enuFieldAskSize
                 GetEODSingle = 0
-            Case ZenveLor.enuField.Trade
+            Case ZenveLor.enuField.enuFieldTradeSize
                 GetEODSingle = 0
             Case Else
                 GetEODSingle = 0
@@ -343,7 +343,7 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
             End With
             
             ' Pass the reset on to the component symbols
-            If mnSymbolType = ZenveLor.enuSymbolType.Group Or mbPairTrader Then
+            If mnSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeGroup Or mbPairTrader Then
                 ' Each component is re-enabled and reset with the same periodicity and
                 ' compression, recursing into nested composites.
                 For Each oRTData In mcolRTData.Values
@@ -365,7 +365,7 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
         Dim sExceptionInfo As String = String.Empty
         
         Try
-            If mnSymbolType = ZenveLor.enuSymbolType.Group OrElse mbPairTrader Then
+            If mnSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeGroup OrElse mbPairTrader Then
                 ' Every periodicity slot is rebuilt. Symbols that are neither groups nor pair
                 ' traders are left untouched.
                 For nPC As Integer = 0 To maryPCS.Length - 1

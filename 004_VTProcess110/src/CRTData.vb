@@ -269,7 +269,7 @@ Imports ZenveLor.modNotify
         ' In server game mode, msName is ignored and the name comes from goGlobals, keyed by
         ' msSymbol. Group uses DisplayGroup, while every other type, GroupIndex included, uses
         ' DisplaySymbol. Setting Name has no visible effect in that mode.
-        If mnSymbolType = enuSymbolType.Group Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeGroup Then
           If goGlobals.ServerGameMode Then
             Name = goGlobals.DisplayGroup(msSymbol)
           Else
@@ -317,7 +317,7 @@ Imports ZenveLor.modNotify
 
         ' This depends only on SymbolType, with GroupIndex and Group both counting.
         ' IsGroupSymbolClass instead reads the symbol class bits, so the two can disagree.
-        IsGroupSymbol = (mnSymbolType = enuSymbolType.GroupIndex) Or (mnSymbolType = enuSymbolType.Group)
+        IsGroupSymbol = (mnSymbolType = enuSymbolType.enuSymbolTypeGroup) Or (mnSymbolType = enuSymbolType.enuSymbolTypeGroup)
 
       Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)

@@ -228,7 +228,7 @@ Partial Public Class CSymbol
 
             ' Look in every table for this symbol.
             For i = 0 To mnNumSymbolTypes - 1
-                If nSymbolType = enuSymbolType.sytNone Or nSymbolType = manSymbolTypes(i) Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeInvalid Or nSymbolType = manSymbolTypes(i) Then
 
                     ' Lookup the symbol and return the appropriate infomation from the table.
                     rsTemp = goGlobals.gdbSymbols.OpenRecordset(masTables(i), DAO.RecordsetTypeEnum.dbOpenTable)
@@ -241,7 +241,7 @@ Partial Public Class CSymbol
 
                         sCountry = rsTemp.Fields("Country").Value
                         sExchange = rsTemp.Fields("Exchange").Value
-                        If manSymbolTypes(i) = enuSymbolType.sytFuture Or manSymbolTypes(i) = enuSymbolType.sytForex Then
+                        If manSymbolTypes(i) = enuSymbolType.enuSymbolTypeFuture Or manSymbolTypes(i) = enuSymbolType.enuSymbolTypeForex Then
                             ' Futures and forex rows carry their real type in FutureSubType. A
                             ' null there falls back to the table's type.
                             nSymbolType = ScreenForNull(rsTemp.Fields("FutureSubType").Value, manSymbolTypes(i))
@@ -367,14 +367,14 @@ Partial Public Class CSymbol
         SetInDatabaseFlags()
 
         ' Special case spread symbol handling.
-        If mnSymbolType = enuSymbolType.sytStockSpread AndAlso mbInDatabase Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread AndAlso mbInDatabase Then
             Dim tmp As enuSymbolType
 
             ' Stock and future spreads share the AllSpreads table, so the row's own SymbolType
             ' decides. Any value other than a stock spread is treated as a future spread.
             tmp = CType(GetFieldInteger("SymbolType"), enuSymbolType)
             If tmp <> mnSymbolType Then
-                mnSymbolType = enuSymbolType.sytFutureSpread
+                mnSymbolType = enuSymbolType.enuSymbolTypeFutureSpread
             End If
         End If
 
@@ -489,7 +489,7 @@ Partial Public Class CSymbol
 
         ' Open joined tables.
         Select Case mnSymbolType
-            Case enuSymbolType.sytFuture, enuSymbolType.sytForex
+            Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeForex
                 sJoinedKey = "Commodity"
             Case Else
                 mbInJoined = False
@@ -499,7 +499,7 @@ Partial Public Class CSymbol
         ' The Commodities recordset stays open across calls and is reseeked for each symbol.
         If mrsJoined Is Nothing Then
             Select Case mnSymbolType
-                Case enuSymbolType.sytFuture, enuSymbolType.sytForex
+                Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeForex
                     mrsJoined = goGlobals.gdbSymbols.OpenRecordset("Commodities", DAO.RecordsetTypeEnum.dbOpenTable)
                     msJoinedFields = goSymbolMgr.RecordsetFields(mrsJoined, mnSymbolType)
                     mrsJoined.Index = "CommodityKey"
@@ -548,7 +548,7 @@ Partial Public Class CSymbol
 
                 If mbInDatabase Or mbInFocusList Then
                     ' For futures and forex, the row's FutureSubType replaces the table's type.
-                    If manSymbolTypes(i) = enuSymbolType.sytFuture Or manSymbolTypes(i) = enuSymbolType.sytForex Then
+                    If manSymbolTypes(i) = enuSymbolType.enuSymbolTypeFuture Or manSymbolTypes(i) = enuSymbolType.enuSymbolTypeForex Then
                         ' Some implementation oddities here.
                         mnSymbolType = GetDBFieldShort("FutureSubType")
 
@@ -1076,14 +1076,14 @@ Partial Public Class CSymbol
             ' values in the new filter.
 
             Select Case mnSymbolType
-                Case enuSymbolType.sytFuture
+                Case enuSymbolType.enuSymbolTypeFuture
                     fPriceFactor = GetDBFieldDouble("PFactor")
                     fMargin = GetDBFieldDouble("Margin")
                     If fPriceFactor = 0 Then
                         fPriceFactor = 1
                     End If
                     fTypicalPrice = GetDBFieldDouble("Typical")
-                Case enuSymbolType.sytForex
+                Case enuSymbolType.enuSymbolTypeForex
                     fPriceFactor = GetDBFieldDouble("LotSize")
                     If fPriceFactor = 0 Then
                         fPriceFactor = 100000
@@ -1326,22 +1326,22 @@ Partial Public Class CSymbol
 
         ' Figure out if type translates into database type.
         Select Case nType
-            Case enuFieldType.fldString
+            Case enuFieldType.enuFieldTypeString
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbText Or rsTemp.Type = DAO.DataTypeEnum.dbMemo
-            Case enuFieldType.fldDate
+            Case enuFieldType.enuFieldTypeDate
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbDate
-            Case enuFieldType.fldBoolean
+            Case enuFieldType.enuFieldTypeBoolean
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbBoolean
-            Case enuFieldType.fldInteger
+            Case enuFieldType.enuFieldTypeLong
                 ' fldInteger accepts byte, integer, long and big-integer columns. fldDouble also
                 ' accepts single and currency columns. The check is on the numeric family, not the
                 ' exact width.
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbByte Or rsTemp.Type = DAO.DataTypeEnum.dbBigInt Or rsTemp.Type = DAO.DataTypeEnum.dbLong Or rsTemp.Type = DAO.DataTypeEnum.dbInteger
-            Case enuFieldType.fldSingle
+            Case enuFieldType.enuFieldTypeSingle
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbSingle
-            Case enuFieldType.fldDouble
+            Case enuFieldType.enuFieldTypeDouble
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbSingle Or rsTemp.Type = DAO.DataTypeEnum.dbDouble Or rsTemp.Type = DAO.DataTypeEnum.dbCurrency
-            Case enuFieldType.fldBinary
+            Case enuFieldType.enuFieldTypeBinary
                 CheckFieldType = rsTemp.Type = DAO.DataTypeEnum.dbBinary
             Case Else
                 ' The field must exist in rs. FieldExists calls this only after the field list
@@ -1406,16 +1406,16 @@ Partial Public Class CSymbol
         '
         ' Load the Commodity from the Symbol Database
         '
-        If mnSymbolType = enuSymbolType.sytFuture _
-           Or mnSymbolType = enuSymbolType.sytFutureSpread _
-           Or mnSymbolType = enuSymbolType.sytForex Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeFuture _
+           Or mnSymbolType = enuSymbolType.enuSymbolTypeFutureSpread _
+           Or mnSymbolType = enuSymbolType.enuSymbolTypeForex Then
 
             ' goWorld supplies the commodity and name first. The database and symbol-length
             ' fallbacks run only when that lookup fails or returns no commodity.
             If Not goWorld.FindSymbolEx(msSymbol, msCommodity, msName, sBogus, sBogus, sBogus, eBogus) _
                Or Len(msCommodity) = 0 Then
 
-                If mnSymbolType = enuSymbolType.sytForex Then
+                If mnSymbolType = enuSymbolType.enuSymbolTypeForex Then
                     If mbInDatabase Then
                         ' A null Commodity in the forex row falls back to the symbol itself.
                         msCommodity = ScreenForNull(mrsDatabase.Fields("Commodity").Value, msSymbol)
@@ -1448,7 +1448,7 @@ Partial Public Class CSymbol
 
                     msBrokerRoute = ScreenForNull(rs.Fields("BrokerRoute").Value, msExchange)
 
-                    If mnSymbolType = enuSymbolType.sytForex Then
+                    If mnSymbolType = enuSymbolType.enuSymbolTypeForex Then
                         ' Forex margin, lot size, pip, spread, leverage, tick size and currency
                         ' rate come from SetCommonFieldsForex, with USD as the global currency.
                         ' The price factor stays 1.
@@ -1473,12 +1473,12 @@ Partial Public Class CSymbol
 
                 rs.Close()
             End If
-        ElseIf mnSymbolType = enuSymbolType.sytOption Then
+        ElseIf mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
 
             ' Options always get a price factor of 100 and read nothing else here.
             mdPriceFactor = 100
 
-        ElseIf mnSymbolType = enuSymbolType.sytStock Then
+        ElseIf mnSymbolType = enuSymbolType.enuSymbolTypeStock Then
 
             If Not (mrsDatabase Is Nothing) Then
                 ' Only US stocks load the name, ExchangeAll, earnings date and consensus estimate.
@@ -1792,34 +1792,34 @@ Partial Public Class CSymbol
             '                 the tables in manSymbolTypes() and masTables in GlobalDecs.Bas.
 
             Select Case nSymType
-                Case enuSymbolType.sytStock
+                Case enuSymbolType.enuSymbolTypeStock
                     GetSymTable = "Stocks"
-                Case enuSymbolType.sytIndustry
+                Case enuSymbolType.enuSymbolTypeGroup
                     GetSymTable = "Industries"
-                Case enuSymbolType.sytCustomGroup
+                Case enuSymbolType.enuSymbolTypeComposite
                     GetSymTable = "CustomGroups"
-                Case enuSymbolType.sytIndex
+                Case enuSymbolType.enuSymbolTypeIndex
                     GetSymTable = "Indexes"
-                Case enuSymbolType.sytStockSpread
+                Case enuSymbolType.enuSymbolTypeStockSpread
                     GetSymTable = "AllSpreads"
-                Case enuSymbolType.sytCommodity
+                Case enuSymbolType.enuSymbolTypeCommodity
                     GetSymTable = "Commodities"
-                Case enuSymbolType.sytFuture
+                Case enuSymbolType.enuSymbolTypeFuture
                     GetSymTable = "Futures"
-                Case enuSymbolType.sytForex
+                Case enuSymbolType.enuSymbolTypeForex
                     GetSymTable = "Futures"
-                Case enuSymbolType.sytFutureSpread
+                Case enuSymbolType.enuSymbolTypeFutureSpread
                     GetSymTable = "AllSpreads"
                 ' Funds are split by first letter. An empty symbol, or one starting A to L in
                 ' either case, goes to Funds_AL. Anything else, digits included, goes to Funds_MZ.
-                Case enuSymbolType.sytFund
+                Case enuSymbolType.enuSymbolTypeFund
                     ' This needs to change to something other than the first letter.... rethink
                     If sSymbol.Length = 0 OrElse (Char.ToUpper(sSymbol(0)) >= "A"c AndAlso Char.ToUpper(sSymbol(0)) <= "L"c) Then
                         GetSymTable = "Funds_AL"
                     Else
                         GetSymTable = "Funds_MZ"
                     End If
-                Case enuSymbolType.sytOption
+                Case enuSymbolType.enuSymbolTypeOption
                     GetSymTable = "Options"
                 Case Else
                     ' Any other type raises rather than returning a table name.
@@ -1836,27 +1836,27 @@ Partial Public Class CSymbol
 
         Try
             Select Case nSymbolType
-                Case enuSymbolType.sytCommodity
+                Case enuSymbolType.enuSymbolTypeCommodity
                     ConvertSymbolTypeToString = TL("Commodity")
-                Case enuSymbolType.sytFund
+                Case enuSymbolType.enuSymbolTypeFund
                     ConvertSymbolTypeToString = TL("Fund")
-                Case enuSymbolType.sytFuture
+                Case enuSymbolType.enuSymbolTypeFuture
                     ConvertSymbolTypeToString = TL("Future")
-                Case enuSymbolType.sytFutureSpread
+                Case enuSymbolType.enuSymbolTypeFutureSpread
                     ConvertSymbolTypeToString = TL("FutureSpread")
-                Case enuSymbolType.sytIndustry
+                Case enuSymbolType.enuSymbolTypeGroup
                     ConvertSymbolTypeToString = TL("Group")
-                Case enuSymbolType.sytIndex
+                Case enuSymbolType.enuSymbolTypeIndex
                     ConvertSymbolTypeToString = TL("Index")
-                Case enuSymbolType.sytNone
+                Case enuSymbolType.enuSymbolTypeInvalid
                     ConvertSymbolTypeToString = TL("Invalid Symbol Type")
-                Case enuSymbolType.sytStock
+                Case enuSymbolType.enuSymbolTypeStock
                     ConvertSymbolTypeToString = TL("Stock")
-                Case enuSymbolType.sytStockSpread
+                Case enuSymbolType.enuSymbolTypeStockSpread
                     ConvertSymbolTypeToString = TL("StockSpread")
-                Case enuSymbolType.sytOption
+                Case enuSymbolType.enuSymbolTypeOption
                     ConvertSymbolTypeToString = TL("Option")
-                Case enuSymbolType.sytCustomGroup
+                Case enuSymbolType.enuSymbolTypeComposite
                     ConvertSymbolTypeToString = TL("Composite")
                 Case Else
                     ' Unrecognised values are shown with their number and are not passed through
@@ -1938,7 +1938,7 @@ Partial Public Class CSymbol
             ' Opening the database symbol recordset.
 
             ' Check for invalid symbol type.
-            If nSymbolType <> enuSymbolType.sytCustomGroup Then
+            If nSymbolType <> enuSymbolType.enuSymbolTypeComposite Then
 
 
                 ' Open the recordset for the specified symbol.
@@ -1991,7 +1991,7 @@ Partial Public Class CSymbol
         ' A failed resolve still continues when a symbol type was resolved. A blank resolved
         ' symbol returns Nothing.
         If Not (goOTProcessCallback.ResolveSymbolEx(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, tResolved)) Then
-            If tResolved.nSymbolType = enuSymbolType.sytNone Then
+            If tResolved.nSymbolType = enuSymbolType.enuSymbolTypeInvalid Then
                 Return Nothing
             End If
         End If
@@ -2177,7 +2177,7 @@ Partial Public Class CSymbol
     Private Function INSSymbol_GetString(ByVal sField As String) As String Implements INSSymbol.GetString
         ' The read getters log where the symbol was found, then raise vbObjectError + 2000 when no
         ' store lists the field with a matching type.
-        If (Not (FieldExists(sField, enuFieldType.fldString, False))) Then
+        If (Not (FieldExists(sField, enuFieldType.enuFieldTypeString, False))) Then
             Log("INSSymbol_GetString: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2199,7 +2199,7 @@ Partial Public Class CSymbol
     Private Function INSSymbol_GetLong(ByVal sField As String) As Integer Implements INSSymbol.GetLong
         ' Unlike the other getters, a failed check is only logged. The read still runs and returns
         ' 0 for an absent field.
-        If (Not (FieldExists(sField, enuFieldType.fldInteger, False))) Then
+        If (Not (FieldExists(sField, enuFieldType.enuFieldTypeLong, False))) Then
             Log("INSSymbol_GetInteger: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2209,7 +2209,7 @@ Partial Public Class CSymbol
     End Function
 
     Private Sub INSSymbol_SetLong(ByVal sField As String, ByVal lValue As Integer) Implements INSSymbol.SetLong
-        If (Not (FieldExists(sField, enuFieldType.fldInteger, False))) Then
+        If (Not (FieldExists(sField, enuFieldType.enuFieldTypeLong, False))) Then
             Log("INSSymbol_SetInteger: Field=" & sField & ", " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2228,7 +2228,7 @@ Partial Public Class CSymbol
 
     Private Function INSSymbol_GetDouble(ByVal sField As String) As Double Implements INSSymbol.GetDouble
         If ( _
-            Not (FieldExists(sField, enuFieldType.fldDouble, False))) Then
+            Not (FieldExists(sField, enuFieldType.enuFieldTypeDouble, False))) Then
             Log("INSSymbol_GetDouble: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2255,7 +2255,7 @@ Partial Public Class CSymbol
     ''' </summary>
     Private Function INSSymbol_GetDate(ByVal sField As String, ByVal bConfirm As Boolean) As Date Implements INSSymbol.GetDate
         If ( _
-            Not (FieldExists(sField, enuFieldType.fldDate, bConfirm))) Then
+            Not (FieldExists(sField, enuFieldType.enuFieldTypeDate, bConfirm))) Then
             Log("INSSymbol_GetDate: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2273,7 +2273,7 @@ Partial Public Class CSymbol
 
     Private Sub INSSymbol_SetDate(ByVal sField As String, ByVal bConfirm As Boolean, ByVal dValue As Date) Implements INSSymbol.SetDate
         If ( _
-            Not (FieldExists(sField, enuFieldType.fldDate, bConfirm))) Then
+            Not (FieldExists(sField, enuFieldType.enuFieldTypeDate, bConfirm))) Then
             Log("INSSymbol_SetDate: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2295,7 +2295,7 @@ Partial Public Class CSymbol
     End Sub
 
     Private Function INSSymbol_GetBoolean(ByVal sField As String) As Boolean Implements INSSymbol.GetBoolean
-        If (Not (FieldExists(sField, enuFieldType.fldBoolean, False))) Then
+        If (Not (FieldExists(sField, enuFieldType.enuFieldTypeBoolean, False))) Then
             Log("INSSymbol_GetBoolean: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")
@@ -2308,7 +2308,7 @@ Partial Public Class CSymbol
 
     Private Sub INSSymbol_SetBoolean(ByVal sField As String, ByVal bValue As Boolean) Implements INSSymbol.SetBoolean
         If ( _
-            Not (FieldExists(sField, enuFieldType.fldBoolean, False))) Then
+            Not (FieldExists(sField, enuFieldType.enuFieldTypeBoolean, False))) Then
             Log("INSSymbol_SetBoolean: " & msSymbol & ", " & msCountry & ", " & msExchange & ", " & mnSymbolType & _
                             ", " & mbInFocusList & ", " & mbInDatabase & _
                             ", " & mbInJoined & ", " & mbInPaths & ").")

@@ -86,14 +86,14 @@ Partial Public Class CTransform
         'Description: Load User Preferences
         Dim sNativeInfo As String = String.Empty
         Try
-            mnPeriodicity = goGlobals.goIni.LoadData(INI_SECT_TRANSFORM, "Periodicity", IIf(bRTAuthorized = True, enuPeriodicity.Intraday, enuPeriodicity.EndOfDay))
+            mnPeriodicity = goGlobals.goIni.LoadData(INI_SECT_TRANSFORM, "Periodicity", IIf(bRTAuthorized = True, enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodDaily))
             mnCompression = goGlobals.goIni.LoadData(INI_SECT_TRANSFORM, "Compression", IIf(bRTAuthorized = True, 5, 1))
             ' Without real-time authorization, a saved intraday setting is replaced by end-of-day
             ' with compression 1 and written back, so it is not loaded again. The defaults are
             ' intraday with compression 5 when authorized, and end-of-day with 1 when not.
             If (bRTAuthorized = False) Then
-                If (mnPeriodicity = enuPeriodicity.Intraday) Then
-                    mnPeriodicity = enuPeriodicity.EndOfDay
+                If (mnPeriodicity = enuPeriodicity.enuPeriodMinutes) Then
+                    mnPeriodicity = enuPeriodicity.enuPeriodDaily
                     mnCompression = 1
                     goGlobals.goIni.SaveData(INI_SECT_TRANSFORM, "Periodicity", mnPeriodicity)
                     goGlobals.goIni.SaveData(INI_SECT_TRANSFORM, "Compression", mnCompression)
@@ -641,7 +641,7 @@ Partial Public Class CTransform
         fLeading = 0
         fTrend = 0
 
-        If (oData.SymbolType = enuSymbolType.Composite) Then
+        If (oData.SymbolType = enuSymbolType.enuSymbolTypeComposite) Then
             Exit Sub
         End If
 
@@ -771,7 +771,7 @@ Partial Public Class CTransform
                     Dim lClockColor As Integer
                     Dim bDataLoadDone As Boolean
 
-                    If (oData.SymbolType = enuSymbolType.Composite) Then
+                    If (oData.SymbolType = enuSymbolType.enuSymbolTypeComposite) Then
                         Continue For
                     End If
 
@@ -909,7 +909,7 @@ Partial Public Class CTransform
 
             ' Time-based and tick periods report their own load state. Other periods are built
             ' from a base period, so the load state of that base period is used.
-            If (CPeriod.IsTimeBased(mnPeriodicity) = True) OrElse (mnPeriodicity = enuPeriodicity.Tick) Then
+            If (CPeriod.IsTimeBased(mnPeriodicity) = True) OrElse (mnPeriodicity = enuPeriodicity.enuPeriodTicks) Then
                 bDataLoadDone = oData.DataLoadDonePC(mnPeriodicity, mnCompression)
             Else
                 Dim oPeriod As IPeriod
@@ -1301,7 +1301,7 @@ Partial Public Class CTransform
 
         If (oMeasureLeading Is Nothing) Then Exit Function
 
-        If (CPeriod.IsTimeBased(nPeriodicity) = True) OrElse (nPeriodicity = enuPeriodicity.Tick) Then
+        If (CPeriod.IsTimeBased(nPeriodicity) = True) OrElse (nPeriodicity = enuPeriodicity.enuPeriodTicks) Then
             bDataLoadDone = oData.DataLoadDonePC(nPeriodicity, nCompression)
         Else
             Dim oPeriod As IPeriod
@@ -1365,10 +1365,10 @@ Partial Public Class CTransform
 
             If (oDP.NumRec <= 0) Then
                 bRecentBar = False
-            ElseIf (oDP.Periodicity = enuPeriodicity.Intraday) Or (oDP.Periodicity = enuPeriodicity.EndOfDay) Then
+            ElseIf (oDP.Periodicity = enuPeriodicity.enuPeriodMinutes) Or (oDP.Periodicity = enuPeriodicity.enuPeriodDaily) Then
                 dLastRec = oDP.Date(oDP.NumRec - 1)
                 bRecentBar = dLastRec > Now().AddDays(-7)
-            ElseIf (oDP.Periodicity = enuPeriodicity.EndOfWeek) Then
+            ElseIf (oDP.Periodicity = enuPeriodicity.enuPeriodWeekly) Then
                 dLastRec = oDP.Date(oDP.NumRec - 1)
                 bRecentBar = dLastRec > Now().AddDays(-60)
             End If
@@ -1573,7 +1573,7 @@ Partial Public Class CTransform
         If (goWorld.IsEODProfile = True) Then
             CalculateLastTradeTick = Now
         ElseIf goWorld.IsRTProfile = True Then
-            CalculateLastTradeTick = oRTData.GetRTFieldDate(enuField.LastTradeDTTM)
+            CalculateLastTradeTick = oRTData.GetRTFieldDate(enuField.enuFieldTradeTime)
             If CalculateLastTradeTick.Ticks = 0 Then CalculateLastTradeTick = Now
         End If
 
@@ -2401,7 +2401,7 @@ Partial Public Class CTransform
 
             Else
                 Dim sPeriod As String
-                Dim nAsDescrpition As CPeriod.enuCPeriodDescription = CPeriod.enuCPeriodDescription.Lantavan
+                Dim nAsDescrpition As CPeriod.enuCPeriodDescription = CPeriod.enuCPeriodDescription.enuRegular
                 sPeriod = sKey.Substring(0, sKey.IndexOf("_"))
                 CPeriod.GetTimeframe(sPeriod, nAsDescrpition, nPeriod, nCompression)
 
@@ -2464,7 +2464,7 @@ Partial Public Class CTransform
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                VBAScriptNotifyPriority = enumNotifyPriority.eHighest
+                VBAScriptNotifyPriority = enumNotifyPriority.enuHighest1
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -2537,25 +2537,25 @@ Partial Public Class CTransform
         sKey = sSymbol & ";" & sCountry & ";" & sExchange & ";"
 
         Select Case nSymbolType
-            Case enuSymbolType.Commodity
+            Case enuSymbolType.enuSymbolTypeCommodity
                 sKey &= "Commodity"
-            Case enuSymbolType.Fund
+            Case enuSymbolType.enuSymbolTypeFund
                 sKey &= "Fund"
-            Case enuSymbolType.Future
+            Case enuSymbolType.enuSymbolTypeFuture
                 sKey &= "Future"
-            Case enuSymbolType.FutureSpread
+            Case enuSymbolType.enuSymbolTypeFutureSpread
                 sKey &= "FutureSpread"
-            Case enuSymbolType.Group
+            Case enuSymbolType.enuSymbolTypeGroup
                 sKey &= "Group"
-            Case enuSymbolType.Index
+            Case enuSymbolType.enuSymbolTypeIndex
                 sKey &= "Index"
-            Case enuSymbolType.Invalid
+            Case enuSymbolType.enuSymbolTypeInvalid
                 sKey &= "Invalid"
-            Case enuSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 sKey &= "Stock"
-            Case enuSymbolType.StockSpread
+            Case enuSymbolType.enuSymbolTypeStockSpread
                 sKey &= "StockSpread"
-            Case enuSymbolType.Composite
+            Case enuSymbolType.enuSymbolTypeComposite
                 sKey &= "Composite"
             Case Else
                 sKey &= Format(nSymbolType)

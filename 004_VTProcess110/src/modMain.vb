@@ -39,6 +39,9 @@ Public Module modMain
 	Friend goSeasonality As CSeasonality
 
 	Public goGraphicalObjects As CGraphicalObjects
+	Public goDataServer As CDataServer
+	Public goTransform As CTransform
+	Public goDataSymbolObject As CSymbol
 	Friend Const COTDATABASE As String = "\Database\cot32.otd"
 	Friend Const SEASONALITYDATABASE As String = "\Database\season32.otd"
 

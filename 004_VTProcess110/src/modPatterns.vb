@@ -137,7 +137,7 @@ Module modPatterns
         End If
 
         dDate = dStartDate
-        bDoSignal = nPatternPower >= enuPatternPower.Weekly And nPatternPower <= enuPatternPower.Daily
+        bDoSignal = nPatternPower >= enuPatternPower.enuPatternPower1 And nPatternPower <= enuPatternPower.enuPatternPower5
         Do While (dDate < goGlobals.LabModeEndDataDate)
             nRecord = oDP.FindRecordByDate(dDate)
             If Not CPeriod.IsTimeBased(oDP.Periodicity) AndAlso nRecord = nPrevRecord Then
@@ -331,7 +331,7 @@ Module modPatterns
             Dim nPower As enuPatternPower
             ' Writes one row per power, each into its own PatternStats table, all for the same
             ' date.
-            For nPower = enuPatternPower.Weekly To enuPatternPower.Daily
+            For nPower = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
                 UpdatePatternStat(oDP, dDate, nPower, oPatternInfo)
             Next
         End If
@@ -403,7 +403,7 @@ Module modPatterns
         Dim str As enuPatternPower
         Dim sTN As String
 
-        For str = enuPatternPower.Weekly To enuPatternPower.Daily
+        For str = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
             sTN = GetPatStatTableName(str)
             DropOldValues(sTN, oDP, False)
         Next
@@ -434,7 +434,7 @@ Module modPatterns
 
     Private Sub AddDateFieldInPatternStats(ByVal oDP As COTDPBase)
         Dim str As enuPatternPower
-        For str = enuPatternPower.Weekly To enuPatternPower.Daily
+        For str = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
             ' A single missing table turns statistics off for all powers, since UpdatePatternStats
             ' writes to every table.
             If Not AddDateColumn(str, oDP) Then

@@ -46,4 +46,13 @@ Public Enum enuChartField
     ''' to Last, which is 3.
     ''' </summary>
     enuChartFieldLastField = enuChartFieldBarEnds
+    ' The statistics of a group's members (004 CRTData.IsGroupStatistic), outside the bar fields.
+    Average = 100
+    Median
+    Lowest
+    Highest
+    Total
+    PctOpenInt
+    AveOpenInt
+    TotalOpenInt
 End Enum

@@ -10,4 +10,22 @@ Public Enum enuDataChangedType
     enuRTData_ReduceBarsPC
     enuRTData_StatusChanged
     enuRTData_StatusChangedPC
+    ' What a data object tells its subscribers (004 CRTData sends, CAnalyze and CRTData receive).
+    DataChangedTypeSymbol
+    DataChangedTypeShiftOnly
+    NetChange
+    DataInitialised
+    lDataTypeReload
+    lDataTypeConnection
+    lDataTypeDestroyed
+    Reset
+    SymbolRenamed
+    NewBar
+    NewLastBar
+    LastBarUpdate
+    Edit
+    EditComplete
+    RecordAdd
+    RecordAddComplete
+    NewRecord
 End Enum

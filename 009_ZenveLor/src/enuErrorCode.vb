@@ -83,4 +83,8 @@ Public Enum enuErrorCode
     enuErrorStreamingServerUnknown = -73
     enuErrorHistoryServerUnknown = -74
     enuErrorSetServerInsterestTimeout = -75
+    ' The feed's API was just installed (004 CDataServer ends the login without a retry), and a
+    ' feed has no intraday bars for the range asked (004 CRTData marks the symbol bad).
+    APIInstalled = -76
+    IntraDayDataUnavailableForSpecifiedTimeRange = -77
 End Enum

@@ -44,4 +44,11 @@ Public Enum enuSymbolType
    ' margin basis (034 CPositionManager, CBrokerUtils).
    enuSymbolTypeFutureOption
    enuSymbolTypeCFD
+   ' The data layer's own kinds of series (004 CRTData): a data set of end-of-day series, yield
+   ' curves and their spot series, and the news and events series of the scan service.
+   EodDataSet
+   YieldCurve
+   YieldCurveSpot
+   enuSymbolTypeOmniNews
+   enuSymbolTypeOmniEvents
 End Enum

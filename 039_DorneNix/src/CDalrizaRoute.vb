@@ -13,7 +13,7 @@ Public Class CDalrizaRoute
 #Region " Properties "
 	Private Property IRoute_AllowDay() As Boolean Implements IRoute.AllowDay
 		Get
-			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.TimeInForce_Day)
+			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.enuDay)
 		End Get
 		Set(ByVal value As Boolean)
 			' Assigning raises error &H80004001 with this class as Source, so the setting
@@ -26,7 +26,7 @@ Public Class CDalrizaRoute
 	''' </summary>
 	Private Property IRoute_AllowDayPlus() As Boolean Implements IRoute.AllowDayPlus
 		Get
-			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.TimeInForce_DayPLUS)
+			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.enuDayPlus)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -45,7 +45,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowGTC() As Boolean Implements IRoute.AllowGTC
 		Get
-			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.TimeInForce_GTC)
+			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.enuGTC)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -53,7 +53,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowIOC() As Boolean Implements IRoute.AllowIOC
 		Get
-			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.TimeInForce_IOC)
+			Return IRoute_IsAllowableTIF(IOrder.enuTimeInForce.enuIOC)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -61,7 +61,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowMarket() As Boolean Implements IRoute.AllowMarket
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_Market)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuMarket)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -69,7 +69,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowMOC() As Boolean Implements IRoute.AllowMOC
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_MarketOnClose)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuMarketClose)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -77,7 +77,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowMOO() As Boolean Implements IRoute.AllowMOO
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_MarketOnOpen)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuMarketOpen)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -111,7 +111,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowStop() As Boolean Implements IRoute.AllowStop
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_Stop)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuStopMarket)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -119,7 +119,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowStopLimit() As Boolean Implements IRoute.AllowStopLimit
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_StopLimit)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuStopLimit)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -135,7 +135,7 @@ Public Class CDalrizaRoute
 	End Property
 	Private Property IRoute_AllowTrailingStop() As Boolean Implements IRoute.AllowTrailingStop
 		Get
-			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.OrderType_TrailingStop)
+			Return IRoute_IsAllowableOrderType(IOrder.enuOrderType.enuTrailingStop)
 		End Get
 		Set(ByVal value As Boolean)
 			Err.Raise(Number:=&H80004001, Source:="CDalrizaRoute", Description:="Set should not be used.")
@@ -171,10 +171,10 @@ Public Class CDalrizaRoute
 	''' </summary>
 	Private Function IRoute_IsAllowableOrderType(ByVal nOrderType As IOrder.enuOrderType) As Boolean Implements IRoute.IsAllowableOrderType
 		Select Case nOrderType
-			Case IOrder.enuOrderType.OrderType_Market, _
-				 IOrder.enuOrderType.OrderType_Limit, _
-				 IOrder.enuOrderType.OrderType_Stop, _
-				 IOrder.enuOrderType.OrderType_StopLimit
+			Case IOrder.enuOrderType.enuMarket, _
+				 IOrder.enuOrderType.enuLimit, _
+				 IOrder.enuOrderType.enuStopMarket, _
+				 IOrder.enuOrderType.enuStopLimit
 
 				Return True
 			Case Else
@@ -188,8 +188,8 @@ Public Class CDalrizaRoute
 	''' </summary>
 	Private Function IRoute_IsAllowableTIF(ByVal nTimeInForce As IOrder.enuTimeInForce) As Boolean Implements IRoute.IsAllowableTIF
 		Select Case nTimeInForce
-			Case IOrder.enuTimeInForce.TimeInForce_Day, _
-				 IOrder.enuTimeInForce.TimeInForce_GTC
+			Case IOrder.enuTimeInForce.enuDay, _
+				 IOrder.enuTimeInForce.enuGTC
 
 				Return True
 			Case Else

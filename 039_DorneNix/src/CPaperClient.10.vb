@@ -34,23 +34,23 @@ Partial Public Class CPaperClient
 
         ' One daily bar is enough to turn fill dates into bar trade dates. With no data or no
         ' records, oTP stays Nothing and the bar dates are left unset.
-        oRcdNSDPBase = moDataManager.GetDP(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.Daily, 1)
+        oRcdNSDPBase = moDataManager.GetDP(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.enuPeriodDaily, 1)
         If (Not (oRcdNSDPBase Is Nothing)) Then
             If (oRcdNSDPBase.NumRec > 0) Then
-                oTP = oRcdNSDPBase.TradePeriod(enuPeriodicity.Daily, 1)
+                oTP = oRcdNSDPBase.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
             End If
         End If
 
         ' First fill: a positive quantity is Buy, and zero or negative is Sellshort. Later fills:
         ' a negative quantity is Sell, and zero or positive is Buytocover.
         If oPosition.NumTransactions = 0 Then
-            nTransactionType = CInt(IIf(tTransaction.fQuantity > 0, IOrder.enuOrderAction.Buy, IOrder.enuOrderAction.Sellshort))
+            nTransactionType = CInt(IIf(tTransaction.fQuantity > 0, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort))
         Else
-            nTransactionType = CInt(IIf(tTransaction.fQuantity < 0, IOrder.enuOrderAction.Sell, IOrder.enuOrderAction.Buytocover))
+            nTransactionType = CInt(IIf(tTransaction.fQuantity < 0, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover))
         End If
 
         ' The fill is added before branching, so Transactions.Length below already includes it.
-        Call oPosition.AddTransaction("", tTransaction.dTransDate, nTransactionType, IOrder.enuOrderType.Market, tTransaction.bMultiLeg, tTransaction.fQuantity, tTransaction.dPrice, tTransaction.dCommission, tTransaction.dFees, dAmount)
+        Call oPosition.AddTransaction("", tTransaction.dTransDate, nTransactionType, IOrder.enuOrderType.enuMarket, tTransaction.bMultiLeg, tTransaction.fQuantity, tTransaction.dPrice, tTransaction.dCommission, tTransaction.dFees, dAmount)
 
         ' An existing position changes only while its ManagerID is still in the open collection.
         ' Otherwise only the transaction added above remains.
@@ -106,7 +106,7 @@ Partial Public Class CPaperClient
             oPosition.AggregateQuantity = tTransaction.fQuantity
 
             'Load A Datapoint
-            oPosition.Periodicity = enuPeriodicity.Daily
+            oPosition.Periodicity = enuPeriodicity.enuPeriodDaily
             oPosition.Compression = 1
 
             If (oTP Is Nothing = False) Then
@@ -352,17 +352,17 @@ ProcError:
                 'Place a generic order
                 tOrderDetails.sAccountName = "Test"
                 tOrderDetails.sSymbol = "CSCO"
-                tOrderDetails.nPeriodicity = enuPeriodicity.Daily
+                tOrderDetails.nPeriodicity = enuPeriodicity.enuPeriodDaily
                 tOrderDetails.nCompression = 1
-                tOrderDetails.nOrderAction = IOrder.enuOrderAction.Buy
-                tOrderDetails.nOrderType = IOrder.enuOrderType.StopOnClose
-                tOrderDetails.nOrderTIF = IOrder.enuTimeInForce.Day
+                tOrderDetails.nOrderAction = IOrder.enuOrderAction.enuBuy
+                tOrderDetails.nOrderType = IOrder.enuOrderType.enuMarketClose
+                tOrderDetails.nOrderTIF = IOrder.enuTimeInForce.enuDay
                 tOrderDetails.sOrderRoute = COrderUtils.DefaultRoute
                 tOrderDetails.fQuantity = 100
                 Call PlaceOrder(tOrderDetails, objResult, listOrders)
 
                 tOrderDetails.sSymbol = "GOOG"
-                tOrderDetails.nOrderAction = IOrder.enuOrderAction.Sell
+                tOrderDetails.nOrderAction = IOrder.enuOrderAction.enuSell
                 Call PlaceOrder(tOrderDetails, objResult, listOrders)
 
                 'SHOW ORDER INFO
@@ -432,7 +432,7 @@ ProcError:
 
         oPosition.AccountName = sAccountName
         oPosition.Symbol = sSymbol
-        oPosition.Periodicity = enuPeriodicity.Daily
+        oPosition.Periodicity = enuPeriodicity.enuPeriodDaily
         oPosition.Compression = 1
 
         ' When symbol info is available it overrides sSymbol, upper-cased, and fills in country,
@@ -456,9 +456,9 @@ ProcError:
         oPosition.EntryPrice = 66.66!
         oPosition.LastPrice = 66.66!
 
-        Call oPosition.AddTransaction("", Today(), IOrder.enuOrderAction.Buy, IOrder.enuOrderType.Market, False, 100, 66.66!, 0, 0, 6666.0005!)
+        Call oPosition.AddTransaction("", Today(), IOrder.enuOrderAction.enuBuy, IOrder.enuOrderType.enuMarket, False, 100, 66.66!, 0, 0, 6666.0005!)
         If bHistorical = True Then
-            Call oPosition.AddTransaction("", Now(), IOrder.enuOrderAction.Sell, IOrder.enuOrderType.Market, False, -100, 77.77!, 0, 0, -7776.9995!)
+            Call oPosition.AddTransaction("", Now(), IOrder.enuOrderAction.enuSell, IOrder.enuOrderType.enuMarket, False, -100, 77.77!, 0, 0, -7776.9995!)
             oPosition.ExitDate = Now()
             oPosition.ExitPrice = 77.77!
         Else

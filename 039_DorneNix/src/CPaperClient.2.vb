@@ -32,14 +32,14 @@ Partial Public Class CPaperClient
 			' This relies on the order of enuOrderEvent: only events up to and including
 			' PartiallyFilled count as still cancellable. Reordering that enum changes which
 			' orders get cancelled here.
-			If oOrder.OrderEvent <= IOrder.enuOrderEvent.PartiallyFilled Then
+			If oOrder.OrderEvent <= IOrder.enuOrderEvent.enuOrderLive Then
 				bRes = bRes And CancelOrder(oOrder.OrderNumber, sError)
 				If bRes = False Then Return False
 			End If
 		Next
 
 		For Each oOrder In mcolOpenConfirmations.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-			If oOrder.OrderEvent <= IOrder.enuOrderEvent.PartiallyFilled Then
+			If oOrder.OrderEvent <= IOrder.enuOrderEvent.enuOrderLive Then
 				bRes = bRes And CancelOrder(oOrder.OrderNumber, sError)
 				If bRes = False Then Return False
 			End If
@@ -99,7 +99,7 @@ Partial Public Class CPaperClient
 		If Not CancelOrdersByUnderlyer(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sToken) Then
 			' A failed cancel is only logged and the position is still closed. Its message
 			' goes to sToken, so sError keeps only close errors.
-			LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sToken), CLogUtils.enuLogFrequency.Always)
+			LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sToken), CLogUtils.enuLogFrequency.enuNormal)
 		End If
 
 		oPositionManager = mcolOpenPositions.Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
@@ -116,7 +116,7 @@ Partial Public Class CPaperClient
 						' Do we have a manually closed position that still needs to be purged?
 						If oPosition.CloseableQuantity = 0.0F Then
 							oPositionManager.RemovePosition(oPosition)
-							moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.RemovedPosition, oPosition)
+							moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.enuPositionRemoved, oPosition)
 
 							' do we need to remove the entire position?
 							If oPositionManager.NumPositions = 0 Then
@@ -135,8 +135,8 @@ Partial Public Class CPaperClient
 									oOrderDetails.sSymbol = oPosition.UnderlyerSymbol
 									oOrderDetails.nPeriodicity = oPosition.Periodicity
 									oOrderDetails.nCompression = oPosition.Compression
-									oOrderDetails.nOrderType = IOrder.enuOrderType.MKT
-									oOrderDetails.nOrderTIF = IOrder.enuTimeInForce.GTC
+									oOrderDetails.nOrderType = IOrder.enuOrderType.enuMarket
+									oOrderDetails.nOrderTIF = IOrder.enuTimeInForce.enuGTC
 									oOrderDetails.sOrderRoute = COrderUtils.DefaultRoute
 									oOrderDetails.fQuantity = 1
 								End If
@@ -158,9 +158,9 @@ Partial Public Class CPaperClient
 								' leg carries its absolute size. For example, -200 gives
 								' BuyToCover 200 and 300 gives Sell 300.
 								If oPosition.CloseableQuantity > 0.0F Then
-									oOrderDetails.anMultiLegOrderActions(nLoopIndex) = IOrder.enuOrderAction.Sell
+									oOrderDetails.anMultiLegOrderActions(nLoopIndex) = IOrder.enuOrderAction.enuSell
 								Else
-									oOrderDetails.anMultiLegOrderActions(nLoopIndex) = IOrder.enuOrderAction.BuyToCover
+									oOrderDetails.anMultiLegOrderActions(nLoopIndex) = IOrder.enuOrderAction.enuCover
 								End If
 								oOrderDetails.afMultiLegQuantities(nLoopIndex) = Math.Abs(oPosition.CloseableQuantity)
 
@@ -172,7 +172,7 @@ Partial Public Class CPaperClient
 					oOrderDetails.nNumLegs = nLoopIndex
 
 					' The multi-leg path returns here and never reaches the final Return bRes.
-					If PlaceOrder(oOrderDetails, sOrderToken) = False Then
+					If PlaceOrder(oOrderDetails, sOrderToken, Nothing) = False Then
 						sError = TL("The order to close the position for '%1' could not be placed!", oOrderDetails.sSymbol)
 						Return False
 					Else
@@ -197,7 +197,7 @@ Partial Public Class CPaperClient
 	End Function
 
 	Public Function CloseSubPosition(ByVal oSubPosition As IPosition, _
-									ByRef sError As String) As Boolean
+									ByRef sError As String) As Boolean Implements IBrokerClient.CloseSubPosition
 
 		Dim sOrderToken As String
 		Dim sNativeError As String = String.Empty
@@ -224,7 +224,7 @@ Partial Public Class CPaperClient
 					If Not oPositionManager Is Nothing Then
 						If oSubPosition.CloseableQuantity = 0.0F Then
 							oPositionManager.RemovePosition(oSubPosition)
-							moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.RemovedPosition, oSubPosition)
+							moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
 							' do we need to remove the entire position?
 							If oPositionManager.NumPositions = 0 Then
 								mcolOpenPositions.RemovePosition(oPositionManager)
@@ -244,17 +244,17 @@ Partial Public Class CPaperClient
 								.nPeriodicity = oSubPosition.Periodicity
 								.nCompression = oSubPosition.Compression
 								If oSubPosition.CloseableQuantity > 0.0F Then
-									.nOrderAction = IOrder.enuOrderAction.Sell
+									.nOrderAction = IOrder.enuOrderAction.enuSell
 								Else
-									.nOrderAction = IOrder.enuOrderAction.BuyToCover
+									.nOrderAction = IOrder.enuOrderAction.enuCover
 								End If
-								.nOrderType = IOrder.enuOrderType.MKT
-								.nOrderTIF = IOrder.enuTimeInForce.GTC
+								.nOrderType = IOrder.enuOrderType.enuMarket
+								.nOrderTIF = IOrder.enuTimeInForce.enuGTC
 								.sOrderRoute = COrderUtils.DefaultRoute
 								.fQuantity = Math.Abs(oSubPosition.CloseableQuantity)
 							End With
 
-							If PlaceOrder(oOrderDetails, sOrderToken) = False Then
+							If PlaceOrder(oOrderDetails, sOrderToken, Nothing) = False Then
 								sError = TL("The order to close the position for '%1' could not be placed!", oSubPosition.Symbol)
 								Return False
 							End If
@@ -266,7 +266,7 @@ Partial Public Class CPaperClient
 				' The Finally block runs on every exit from the inner Try, including the early
 				' Return statements. For an option, the data object is freed under the symbol
 				' returned by OptionSymbolOSIToDalriza.
-				If oSubPosition.SymbolType = enuSymbolType.Option Then
+				If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					Dim sExpirationSymbol As String = VelnoMex.modOptionsUtils.OptionSymbolOSIToDalriza(oSubPosition.Symbol)
 
 					moDataManager.FreeDataObject(sExpirationSymbol, oSubPosition.Country, oSubPosition.Exchange, oSubPosition.SymbolType)
@@ -410,13 +410,13 @@ Partial Public Class CPaperClient
 							.CurrentBP = .CurrentEquity
 						End If
 						.Commissions.SetCommissions(oCommissions)
-						.TaxType = IAccount.enuTaxType.STCG
-						.AddTransaction(dDate, IAccount.enuTransactionType.AcctOpen, .CurrentCash, "Opening balance")
+						.TaxType = IAccount.enuTaxType.enuTaxable
+						.AddTransaction(dDate, IAccount.enuTransactionType.enuDeposit, .CurrentCash, "Opening balance")
 					End With
 
 					mcolAccounts.AddAccount(oAccount.AccountName, oAccount)
 					moAccountData.Add(oAccount)
-					moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.Added, oAccount)
+					moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountAdded, oAccount)
 
 					' The default is set last because SetDefaultAccount only acts on accounts
 					' already in mcolAccounts.
@@ -472,13 +472,13 @@ Partial Public Class CPaperClient
 				moAccountData.Update(oAccount)
 			Next
 
-			moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.DefaultSet, mcolAccounts.Account(sAccountName))
+			moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountDefaultChanged, mcolAccounts.Account(sAccountName))
 			Return True
 		End If
 
 	End Function
 
-	Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+	Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements IBrokerClient.DeleteAllAccounts
 		Dim oAccount As IAccount
 		Dim sNativeError As String = String.Empty
 
@@ -497,7 +497,7 @@ Partial Public Class CPaperClient
 
 	End Function
 
-	Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean
+	Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements IBrokerClient.DeleteAccount
 
 		Dim sNativeError As String = String.Empty
 
@@ -575,7 +575,7 @@ Partial Public Class CPaperClient
 
 					' The notification goes out before RemoveAccount because it still looks
 					' the account up in mcolAccounts.
-					moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.Deleted, mcolAccounts.Account(sAccountName))
+					moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountRemoved, mcolAccounts.Account(sAccountName))
 					mcolAccounts.RemoveAccount(sAccountName)
 					Return True
 				Else
@@ -596,7 +596,7 @@ Partial Public Class CPaperClient
 
 #Region "Order Maintenance"
 
-	Private Function PlaceOrder(ByVal oOrderDetails As CTypePlaceOrderDetails, ByRef sOrderToken As String, Optional ByRef aoOrdersToSubmit As List(Of ITradePlanOrder) = Nothing) As Boolean Implements IBrokerClient.PlaceOrder
+	Private Function PlaceOrder(ByVal oOrderDetails As CTypePlaceOrderDetails, ByRef sOrderToken As String, ByRef aoOrdersToSubmit As List(Of ITradePlanOrder)) As Boolean Implements IBrokerClient.PlaceOrder
 		Dim dEntryTime As Date
 		Dim dDate1 As Date
 		Dim dDate2 As Date
@@ -636,7 +636,7 @@ Partial Public Class CPaperClient
 			If oDataPackage.Period.Calculated Then
 				oOrderDetails.nPeriodicity = oDataPackage.Period.BasePeriodicity
 				oOrderDetails.nCompression = oDataPackage.Period.BaseCompression
-				oDataPackage = oDataPackage.GetDP(enuDPConfirmation.DayOnly, oOrderDetails.nPeriodicity, oOrderDetails.nCompression)
+				oDataPackage = oDataPackage.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oOrderDetails.nPeriodicity, oOrderDetails.nCompression)
 				If oDataPackage Is Nothing OrElse oDataPackage.NumRec <= 0 Then
 					sOrderToken = "No Data"
 					Return False
@@ -669,14 +669,14 @@ Partial Public Class CPaperClient
 			' price, and otherwise when the entry time is outside the session.
 			If moOTUtility.SimMode = True Then
 				' Convert a market order to a market on open order if there is no price...
-				If oOrderDetails.nOrderType = IOrder.enuOrderType.MKT And oOrderDetails.dStopPrice = 0.0 Then
-					oOrderDetails.nOrderType = IOrder.enuOrderType.MOO
+				If oOrderDetails.nOrderType = IOrder.enuOrderType.enuMarket And oOrderDetails.dStopPrice = 0.0 Then
+					oOrderDetails.nOrderType = IOrder.enuOrderType.enuMarketOpen
 				End If
 			Else
 				' Check for an order submitted outside of market hours...
-				If oOrderDetails.nOrderType = IOrder.enuOrderType.MKT And Not oSymbolTradePeriod.InSession(dEntryTime) Then
+				If oOrderDetails.nOrderType = IOrder.enuOrderType.enuMarket And Not oSymbolTradePeriod.InSession(dEntryTime) Then
 					' Convert to a market on open order...
-					oOrderDetails.nOrderType = IOrder.enuOrderType.MOO
+					oOrderDetails.nOrderType = IOrder.enuOrderType.enuMarketOpen
 				End If
 			End If
 
@@ -693,7 +693,7 @@ Partial Public Class CPaperClient
 			If mcolAccounts.Account(oOrder.AccountName).RequireNotificationConfirmation = True AndAlso _
 					oOrder.Submitted = False AndAlso oOrder.MultiLeg = False Then
 				AddOpenConfirmation(oOrder)
-				moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.AddedConfirmation, oOrder)
+				moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderSubmitted, oOrder)
 			Else
 				AddOpenOrder(oOrder)
 				' The order goes into the open collection before processing, and the result of

@@ -75,7 +75,7 @@ Partial Public Class CPaperClient
             ' The clone is taken before any field changes, so OrderBeingReplaced keeps the prior
             ' values and is marked as a Replaced event.
             oOrder.OrderBeingReplaced = oOrder.Clone()
-            oOrder.OrderBeingReplaced.OrderEvent = IOrder.enuOrderEvent.Replaced
+            oOrder.OrderBeingReplaced.OrderEvent = IOrder.enuOrderEvent.enuOrderReplacePlaced
             oDP = moDataManager.GetDP(oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, oOrder.Periodicity, oOrder.Compression)
             ' Without bars for the order's symbol and periodicity there is no last date to base
             ' the new order dates on, so the replacement is refused.
@@ -88,11 +88,11 @@ Partial Public Class CPaperClient
             ' Only the prices the new order type uses are overwritten; any other price keeps its
             ' earlier value.
             Select Case oOrder.OrderType
-                Case IOrder.enuOrderType.Limit
+                Case IOrder.enuOrderType.enuLimit
                     oOrder.LimitPrice = oOrderDetails.dLimitPrice
-                Case IOrder.enuOrderType.StopMarket
+                Case IOrder.enuOrderType.enuStopMarket
                     oOrder.StopPrice = oOrderDetails.dStopPrice
-                Case IOrder.enuOrderType.StopLimit
+                Case IOrder.enuOrderType.enuStopLimit
                     oOrder.StopPrice = oOrderDetails.dStopPrice
                     oOrder.LimitPrice = oOrderDetails.dLimitPrice
             End Select
@@ -104,7 +104,7 @@ Partial Public Class CPaperClient
                 oOrder.OrderDate = dOrderDate
                 oOrder.BarSubmittedDate = dBarSubmittedDate
                 moOrderData.Update(oOrder, False)
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.Replaced, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oOrder)
                 Return ProcessOrder(oOrder, oDP, nLastRec, dOrderDate)
             End If
             Return False
@@ -169,7 +169,7 @@ Partial Public Class CPaperClient
     Private Function SupportedMode(ByVal nMode As enuMode) As Boolean Implements IBrokerClient.SupportedMode
         ' Optimize is not listed, so ProcessSymbolPortfolio, NotifyTrades and non-spread votes do
         ' nothing in that mode.
-        Return nMode = enuMode.RealTime Or nMode = enuMode.EndOfDay Or nMode = enuMode.Backtest Or nMode = enuMode.Simulation Or nMode = enuMode.Replay
+        Return nMode = enuMode.REAL_MODE Or nMode = enuMode.AUTO_MODE Or nMode = enuMode.LAB_MODE Or nMode = enuMode.SIMULATION_MODE Or nMode = enuMode.GAME_MODE
     End Function
 
     Private Sub AddOpenNotification(ByVal oNotification As IOrderNotification) Implements IBrokerClient.AddOpenNotification
@@ -243,7 +243,7 @@ Partial Public Class CPaperClient
     ''' nothing for an unknown account or an empty transaction list. A Nothing transaction list also
     ''' skips everything, including the EquityUpdated notification.
     ''' </summary>
-    Public Sub UpdateEquityCurve(ByVal sAccountName As String)
+    Public Sub UpdateEquityCurve(ByVal sAccountName As String) Implements IBrokerClient.UpdateEquityCurve
         Dim bStartSet As Boolean
         Dim dMaxDrawdown As Double
         Dim dMaxDrawdownPct As Double
@@ -333,16 +333,16 @@ Partial Public Class CPaperClient
                 ' Entry quantity is the sum of Buy and SellShort transactions only; exit
                 ' transactions are ignored.
                 For nTrans = 0 To oPosition.Transactions.Count - 1
-                    If oPosition.Transactions(nTrans).nOrderAction = IOrder.enuOrderAction.Buy OrElse oPosition.Transactions(nTrans).nOrderAction = IOrder.enuOrderAction.SellShort Then
+                    If oPosition.Transactions(nTrans).nOrderAction = IOrder.enuOrderAction.enuBuy OrElse oPosition.Transactions(nTrans).nOrderAction = IOrder.enuOrderAction.enuSellShort Then
                         fQuantity += oPosition.Transactions(nTrans).fQuantity
                     End If
                 Next
                 ' Invested capital is priced by symbol type. Options use entry price times price
                 ' factor; futures, forex and future spreads use margin per unit; everything else
                 ' uses entry price. Example: 100 shares entered at 50 gives 5000.
-                If oPosition.SymbolType = enuSymbolType.[Option] Then
+                If oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     dInvested = Math.Abs(fQuantity) * oPosition.EntryPrice * oPosition.PriceFactor
-                ElseIf oPosition.SymbolType = enuSymbolType.Future OrElse oPosition.SymbolType = enuSymbolType.Forex OrElse oPosition.SymbolType = enuSymbolType.FutureSpread Then
+                ElseIf oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureSpread Then
                     dInvested = Math.Abs(fQuantity) * oPosition.Margin
                 Else
                     dInvested = Math.Abs(fQuantity) * oPosition.EntryPrice
@@ -415,11 +415,11 @@ Partial Public Class CPaperClient
                     ElseIf oPosition.EntryDate.Date <= dDate Then
                         ' Options are valued only outside backtest, simulation and optimize modes.
                         ' In those modes they add neither open profit nor invested amount.
-                        If oPosition.SymbolType <> enuSymbolType.[Option] OrElse (goGlobals.Mode <> enuMode.Backtest AndAlso goGlobals.Mode <> enuMode.Simulation AndAlso goGlobals.Mode <> enuMode.Optimize) Then
+                        If oPosition.SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse (goGlobals.Mode <> enuMode.LAB_MODE AndAlso goGlobals.Mode <> enuMode.SIMULATION_MODE AndAlso goGlobals.Mode <> enuMode.HOT_STRATEGY_FINDER_MODE) Then
                             If dDate = goGlobals.OT_Now() Then
                                 oDP = moDataManager.GetDP(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, oPosition.Periodicity, oPosition.Compression)
                             Else
-                                oDP = moDataManager.GetDP(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, enuPeriodicity.Daily, 1)
+                                oDP = moDataManager.GetDP(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, enuPeriodicity.enuPeriodDaily, 1)
                             End If
                             If oDP IsNot Nothing Then
                                 nRec = oDP.FindRecordByDate(dDate)
@@ -445,9 +445,9 @@ Partial Public Class CPaperClient
                                     ' Invested is the absolute sum of transaction amounts, taken
                                     ' before the unrealized profit is added to dPosValue.
                                     dInvested += Math.Abs(dPosValue)
-                                    If oPosition.SymbolType = enuSymbolType.Forex Then
+                                    If oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                                         dPosValue += (fClose - oPosition.EntryPrice) / oDP.ProfitData.ExchangeRate * oDP.ProfitData.PriceFactor * fQuantity
-                                    ElseIf oPosition.SymbolType = enuSymbolType.Future OrElse oPosition.SymbolType = enuSymbolType.[Option] Then
+                                    ElseIf oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                                         dPosValue += (fClose - oPosition.EntryPrice) * oDP.ProfitData.PriceFactor * fQuantity
                                     Else
                                         dPosValue += CalcStocksOpenPL(fQuantity, fClose)
@@ -505,7 +505,7 @@ Partial Public Class CPaperClient
             End If
             oAccount.EquityDates = adEquityDates
             oAccount.EquityValues = adEquity
-            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.EquityUpdated, oAccount)
+            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuEquityCurveUpdated, oAccount)
         End If
     End Sub
 
@@ -726,7 +726,7 @@ Partial Public Class CPaperClient
                 ' Ticks outside the daily session are skipped. Every in-session tick runs the full
                 ' order, option, profit and account update, so a batch of n ticks repeats that
                 ' work n times.
-                If Not oRTData.TradePeriodPC(enuPeriodicity.Daily, 1).InSession(adTimes(nTick)) Then
+                If Not oRTData.TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(adTimes(nTick)) Then
                     Continue For
                 End If
                 ProcessOrders(oRTData)
@@ -757,7 +757,7 @@ Partial Public Class CPaperClient
 
     Private Sub INSAnalyzeNotify_NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPrevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
         ' Intraday votes are ignored unless the utility is in simulation mode.
-        If nPeriodicity < enuPeriodicity.Daily AndAlso Not moOTUtility.SimMode() Then
+        If nPeriodicity < enuPeriodicity.enuPeriodDaily AndAlso Not moOTUtility.SimMode() Then
             Exit Sub
         End If
         Dim colSymbols As List(Of String)
@@ -766,7 +766,7 @@ Partial Public Class CPaperClient
         ' Spread votes are passed to each leg by calling this method again with the leg's own
         ' symbol data and the same signals. The mode and open-market checks then apply per leg
         ' rather than to the spread.
-        If nSymbolType = enuSymbolType.StockSpread OrElse nSymbolType = enuSymbolType.FutureSpread Then
+        If nSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse nSymbolType = enuSymbolType.enuSymbolTypeFutureSpread Then
             colSymbols = CSymbolUtils.GetSpreadSymbols(sSymbol, nSymbolType)
             If colSymbols.Count > 0 Then
                 moOTUtility.GetSymbolInfo(colSymbols(0), sCountry, oLeg1)

@@ -99,7 +99,7 @@ Partial Public Class CPaperClient
             dFillPrice = adFillPrices(i)
             oPositions(i) = InitPosition(oOrder, dFillPrice)
             oAccount = mcolAccounts.Account(oOrder.AccountName)
-            If oOrder.OrderAction = IOrder.enuOrderAction.Buy Then
+            If oOrder.OrderAction = IOrder.enuOrderAction.enuBuy Then
                 fOrderQuantity = oPositions(i).PendingBuyQuantity
             Else
                 fOrderQuantity = -oPositions(i).PendingSellQuantity
@@ -107,7 +107,7 @@ Partial Public Class CPaperClient
 
             ' Option margin and price factor are set only when the position has no
             ' transactions yet, so later fills keep the values from the first fill.
-            If oPositions(i).NumTransactions = 0 AndAlso oPositions(i).SymbolType = enuSymbolType.OptOption Then
+            If oPositions(i).NumTransactions = 0 AndAlso oPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 oPositions(i).Margin = modCalculations.CalcOptionsMargin(oPositions(i).OptionContract, oDP, nRec, fOrderQuantity, dFillPrice)
                 oPositions(i).PriceFactor = oPositions(i).OptionContract.Unit
             End If
@@ -115,7 +115,7 @@ Partial Public Class CPaperClient
             '****************************************************************************************************
             '                                  1. Calculate the cash needed.
             '****************************************************************************************************
-            If oPositions(i).SymbolType = enuSymbolType.OptFutures OrElse oPositions(i).SymbolType = enuSymbolType.Futures OrElse oPositions(i).SymbolType = enuSymbolType.OptOption Then
+            If oPositions(i).SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPositions(i).SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 dInvestment = modCalculations.CalcMarginBasedInvestment(-fOrderQuantity, oPositions(i).Margin)
             Else
                 dInvestment = modCalculations.CalcStocksOpenPL(-fOrderQuantity, dFillPrice)
@@ -163,13 +163,13 @@ Partial Public Class CPaperClient
         oAccount = mcolAccounts.Account(oOrder.AccountName)
         ' Sign convention: buys add quantity and other actions subtract it. A buy of 100 gives
         ' +100, and a later sell of 100 gives -100, bringing the aggregate back to 0.
-        If oOrder.OrderAction = IOrder.enuOrderAction.Buy Then
+        If oOrder.OrderAction = IOrder.enuOrderAction.enuBuy Then
             fOrderQuantity = oPosition.PendingBuyQuantity
         Else
             fOrderQuantity = -oPosition.PendingSellQuantity
         End If
 
-        If oPosition.NumTransactions = 0 AndAlso oPosition.SymbolType = enuSymbolType.OptOption Then
+        If oPosition.NumTransactions = 0 AndAlso oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPosition.Margin = modCalculations.CalcOptionsMargin(oPosition.OptionContract, oDP, nRec, fOrderQuantity, dFillPrice)
             oPosition.PriceFactor = oPosition.OptionContract.Unit
         End If
@@ -177,7 +177,7 @@ Partial Public Class CPaperClient
         '****************************************************************************************************
         '                                  1. Calculate the cash needed.
         '****************************************************************************************************
-        If oPosition.SymbolType = enuSymbolType.OptFutures OrElse oPosition.SymbolType = enuSymbolType.Futures OrElse oPosition.SymbolType = enuSymbolType.OptOption Then
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             dInvestment = modCalculations.CalcMarginBasedInvestment(-fOrderQuantity, oPosition.Margin)
         Else
             dInvestment = modCalculations.CalcStocksOpenPL(-fOrderQuantity, dFillPrice)
@@ -209,7 +209,7 @@ Partial Public Class CPaperClient
             '****************************************************************************************************
             '                                  4. Update order.
             '****************************************************************************************************
-            oOrder.OrderEvent = IOrder.enuOrderEvent.FullyFilled
+            oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
             oOrder.QuantityFilled = fOrderQuantity
             oOrder.LastPrice = dFillPrice
             oOrder.ExecutionPrice = dFillPrice
@@ -248,12 +248,12 @@ Partial Public Class CPaperClient
 
                 ' The position is reported as Changed with its exit date and price set before
                 ' it is removed.
-                UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.Changed)
+                UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdated)
                 RemoveOpenPositionEx(oPosition, True)
             Else
                 oPositionManager = mcolOpenPositions.Position(oPosition.AccountName, oPosition.UnderlyerSymbol, oPosition.UnderlyerCountry, oPosition.UnderlyerExchange, oPosition.UnderlyerSymbolType)
                 If oPositionManager.ContainsPosition(oPosition.Symbol, oPosition.SymbolType) Then
-                    UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.Changed)
+                    UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdated)
                 Else
                     AddOpenPosition(oPosition)
                 End If
@@ -265,7 +265,7 @@ Partial Public Class CPaperClient
             ' commission, so cash and realized P/L agree.
             oAccount.CurrentCash = oAccount.CurrentCash + dInvestment - oOrder.Commission
             UpdateAccount(oAccount, False)
-            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.Filled, oOrder)
+            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderExecuted, oOrder)
             Return True
         Else
             If oPosition.AggregateQuantity = 0 Then
@@ -291,18 +291,18 @@ Partial Public Class CPaperClient
 
         oPosition = InitPosition(oOrder, dFillPrice)
         oAccount = mcolAccounts.Account(oOrder.AccountName)
-        If oOrder.OrderAction = IOrder.enuOrderAction.Cover Then
+        If oOrder.OrderAction = IOrder.enuOrderAction.enuCover Then
             fOrderQuantity = oPosition.PendingBuyQuantity
         Else
             fOrderQuantity = -oPosition.PendingSellQuantity
         End If
 
-        If oPosition.NumTransactions = 0 AndAlso oPosition.SymbolType = enuSymbolType.OptOption Then
+        If oPosition.NumTransactions = 0 AndAlso oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPosition.Margin = modCalculations.CalcOptionsMargin(oPosition.OptionContract, oDP, nRec, fOrderQuantity, dFillPrice)
             oPosition.PriceFactor = oPosition.OptionContract.Unit
         End If
 
-        If oPosition.SymbolType = enuSymbolType.OptFutures OrElse oPosition.SymbolType = enuSymbolType.Futures OrElse oPosition.SymbolType = enuSymbolType.OptOption Then
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             ' Margin-based instruments use the open P/L at the fill price as the cash amount,
             ' not the margin investment used on entry.
             dAmount = modCalculations.CalcMarginBasedOpenPL(oPosition, dFillPrice, -fOrderQuantity, moOTUtility, moDataManager)
@@ -321,7 +321,7 @@ Partial Public Class CPaperClient
         '****************************************************************************************************
         '                                  4. Update order.
         '****************************************************************************************************
-        oOrder.OrderEvent = IOrder.enuOrderEvent.FullyFilled
+        oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
         oOrder.QuantityFilled = fOrderQuantity
         oOrder.LastPrice = dFillPrice
         oOrder.ExecutionPrice = dFillPrice
@@ -352,12 +352,12 @@ Partial Public Class CPaperClient
             oPosition.ExitDate = oOrder.ExecutionDate
             oPosition.ExitPrice = dFillPrice
 
-            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.Changed)
+            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdated)
             RemoveOpenPositionEx(oPosition, True)
         Else
             oPositionManager = mcolOpenPositions.Position(oPosition.AccountName, oPosition.UnderlyerSymbol, oPosition.UnderlyerCountry, oPosition.UnderlyerExchange, oPosition.UnderlyerSymbolType)
             If oPositionManager.ContainsPosition(oPosition.Symbol, oPosition.SymbolType) Then
-                UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.Changed)
+                UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdated)
             Else
                 AddOpenPosition(oPosition)
             End If
@@ -367,7 +367,7 @@ Partial Public Class CPaperClient
 
         oAccount.CurrentCash = oAccount.CurrentCash + dAmount - oOrder.Commission
         UpdateAccount(oAccount, False)
-        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.Filled, oOrder)
+        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderExecuted, oOrder)
 
         Return True
 
@@ -406,7 +406,7 @@ Partial Public Class CPaperClient
                     oMultiLeg.Symbol = oOrderDetails.aoMultiLegOptionContracts(i).Symbol
                     oOrder.Country = oDP.Country
                     oOrder.Exchange = oDP.Exchange
-                    oMultiLeg.SymbolType = enuSymbolType.OptOption
+                    oMultiLeg.SymbolType = enuSymbolType.enuSymbolTypeOption
                     oMultiLeg.OptionContract = oOrderDetails.aoMultiLegOptionContracts(i)
 
                     oOrder.UnderlyerSymbol = oDP.Symbol
@@ -429,7 +429,7 @@ Partial Public Class CPaperClient
                 oOrder.Symbol = oOrderDetails.OptionContract.Symbol
                 oOrder.Country = oDP.Country
                 oOrder.Exchange = oDP.Exchange
-                oOrder.SymbolType = enuSymbolType.OptOption
+                oOrder.SymbolType = enuSymbolType.enuSymbolTypeOption
                 oOrder.OptionContract = oOrderDetails.OptionContract
 
                 oOrder.UnderlyerSymbol = oDP.Symbol
@@ -454,7 +454,7 @@ Partial Public Class CPaperClient
         oOrder.Margin = oDP.ProfitData.Margin
         oOrder.AccountName = oOrderDetails.sAccountName
         oOrder.OrderType = oOrderDetails.nOrderType
-        oOrder.OrderEvent = IOrder.enuOrderEvent.WaitingTransmission
+        oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderNotSubmitted
         oOrder.TimeInForce = oOrderDetails.nOrderTIF
         oOrder.Route = oOrderDetails.sOrderRoute
         oOrder.LimitPrice = oOrderDetails.dLimitPrice
@@ -465,13 +465,13 @@ Partial Public Class CPaperClient
             oOrder.LastPrice = 0
             For i = 0 To oOrderDetails.nNumLegs - 1
                 oMultiLeg = oOrder.MultiLegs(i)
-                If oMultiLeg.OrderAction = IOrder.enuOrderAction.Buy OrElse oMultiLeg.OrderAction = IOrder.enuOrderAction.Cover Then
+                If oMultiLeg.OrderAction = IOrder.enuOrderAction.enuBuy OrElse oMultiLeg.OrderAction = IOrder.enuOrderAction.enuCover Then
                     bIsMultiLegBuyOrder = True
                 Else
                     bIsMultiLegBuyOrder = False
                 End If
 
-                If oMultiLeg.SymbolType = enuSymbolType.OptOption Then
+                If oMultiLeg.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     oOptionContract = oDP.OptionData.GetOptionContract(oMultiLeg.Symbol)
                     If oOptionContract IsNot Nothing Then
                         If oOptionContract.Contract.IsFromRealChain Then
@@ -505,11 +505,11 @@ Partial Public Class CPaperClient
         Else
             ' If the option contract is not found, LastPrice stays 0 and the tick-size floor
             ' below raises it to one tick.
-            If oOrder.SymbolType = enuSymbolType.OptOption Then
+            If oOrder.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 oOptionContract = oDP.OptionData.GetOptionContract(oOrder.Symbol)
                 If oOptionContract IsNot Nothing Then
                     If oOptionContract.Contract.IsFromRealChain Then
-                        COrderUtils.GetOptionPrice((oOrder.OrderAction = IOrder.enuOrderAction.Buy OrElse oOrder.OrderAction = IOrder.enuOrderAction.Cover), oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, oOptionContract, , , , dOptionPrice, moDataManager)
+                        COrderUtils.GetOptionPrice((oOrder.OrderAction = IOrder.enuOrderAction.enuBuy OrElse oOrder.OrderAction = IOrder.enuOrderAction.enuCover), oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, oOptionContract, , , , dOptionPrice, moDataManager)
                         oOrder.LastPrice = dOptionPrice
                     Else
                         If oDP.NumRec > 0 Then
@@ -616,13 +616,13 @@ Partial Public Class CPaperClient
             RejectOrder(oOrder, oAccount, sMessage)
         End If
 
-        If oOrder.OrderEvent = IOrder.enuOrderEvent.WaitingTransmission Then
-            oOrder.OrderEvent = IOrder.enuOrderEvent.Processing
+        If oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderNotSubmitted Then
+            oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderLive
             moOrderData.Update(oOrder, False)
-            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.Acknowledged, oOrder)
+            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderAcknowledged, oOrder)
         End If
 
-        If oOrder.OrderEvent = IOrder.enuOrderEvent.Processing Then
+        If oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderLive Then
             Return ProcessLiveOrder(oOrder, oDP, nEndRec, dCurrentDate)
         Else
             Return bSuccess

@@ -71,7 +71,7 @@ Partial Public Class CPaperClient
                 anOrderAction(nIndex) = oMultiLeg.OrderAction
                 afOrderQuantity(nIndex) = oMultiLeg.Quantity
 
-                If anSymbolType(nIndex) = enuSymbolType.Option Then aoOptionContracts(nIndex) = oDP.OptionData.GetOptionContract(oMultiLeg.Symbol)
+                If anSymbolType(nIndex) = enuSymbolType.enuSymbolTypeOption Then aoOptionContracts(nIndex) = oDP.OptionData.GetOptionContract(oMultiLeg.Symbol)
 
                 oMultiLeg = Nothing
             Next nIndex
@@ -89,14 +89,14 @@ Partial Public Class CPaperClient
             anOrderAction(0) = oOrder.OrderAction
             afOrderQuantity(0) = oOrder.Quantity
 
-            If oOrder.SymbolType = enuSymbolType.Option Then _
+            If oOrder.SymbolType = enuSymbolType.enuSymbolTypeOption Then _
                 aoOptionContracts(0) = oDP.OptionData.GetOptionContract(oOrder.Symbol)
         End If
 
         For nIndex = 0 To nNumMultiLeg - 1
             ' Every option leg must have contract data before any bar is evaluated; one
             ' missing contract rejects the whole order.
-            If anSymbolType(nIndex) = enuSymbolType.Option AndAlso aoOptionContracts(nIndex) Is Nothing Then
+            If anSymbolType(nIndex) = enuSymbolType.enuSymbolTypeOption AndAlso aoOptionContracts(nIndex) Is Nothing Then
                 RejectOrder(oOrder, oAccount, TL("Could not obtain option contract data."))
                 Return False
             End If
@@ -118,7 +118,7 @@ Partial Public Class CPaperClient
             ReDim adLowPrice(nNumMultiLeg - 1)
 
             For nIndex = 0 To nNumMultiLeg - 1
-                If anSymbolType(nIndex) <> enuSymbolType.Option Then
+                If anSymbolType(nIndex) <> enuSymbolType.enuSymbolTypeOption Then
                     adOpenPrice(nIndex) = oDP.Open(nRec2)
                     adClosePrice(nIndex) = oDP.Close(nRec2)
                     adHighPrice(nIndex) = oDP.High(nRec2)
@@ -127,7 +127,7 @@ Partial Public Class CPaperClient
                     If aoOptionContracts(nIndex).Contract.IsFromRealChain Then
                         Dim bBuyOption As Boolean
 
-                        If anOrderAction(nIndex) = IOrder.enuOrderAction.Buy OrElse anOrderAction(nIndex) = IOrder.enuOrderAction.BuyToCover Then
+                        If anOrderAction(nIndex) = IOrder.enuOrderAction.enuBuy OrElse anOrderAction(nIndex) = IOrder.enuOrderAction.enuCover Then
                             bBuyOption = True
                         Else
                             bBuyOption = False
@@ -178,7 +178,7 @@ Partial Public Class CPaperClient
                 ' times price and sold legs subtract it. Example: buy 1 closing at 2.00 and
                 ' sell 2 closing at 0.75 give a net close of 2.00 - 1.50 = 0.50.
                 If oOrder.MultiLeg Then
-                    If anOrderAction(nIndex) = IOrder.enuOrderAction.Buy OrElse anOrderAction(nIndex) = IOrder.enuOrderAction.BuyToCover Then
+                    If anOrderAction(nIndex) = IOrder.enuOrderAction.enuBuy OrElse anOrderAction(nIndex) = IOrder.enuOrderAction.enuCover Then
                         dEstimatedClosePrice += Math.Abs(afOrderQuantity(nIndex)) * adClosePrice(nIndex)
                         dEstimatedOpenPrice += Math.Abs(afOrderQuantity(nIndex)) * adOpenPrice(nIndex)
                         dEstimatedLowPrice += Math.Abs(afOrderQuantity(nIndex)) * adLowPrice(nIndex)
@@ -209,7 +209,7 @@ Partial Public Class CPaperClient
 
             ' Day time in force is judged against the daily session, whatever the periodicity
             ' of the data series.
-            If IsOrderWithinTIF(oOrder, oDP.TradePeriod(enuPeriodicity.Daily, CShort(1))) Then
+            If IsOrderWithinTIF(oOrder, oDP.TradePeriod(enuPeriodicity.enuPeriodDaily, CShort(1))) Then
                 ' Passing both the submission record and the current record lets the readiness
                 ' check treat the submission bar specially.
                 If IsOrderReady(oOrder, oDP.TradePeriod(oDP.Periodicity, oDP.Compression), dDate, nRec, nRec2, dEstimatedClosePrice, dEstimatedLowPrice, dEstimatedHighPrice) Then
@@ -234,7 +234,7 @@ Partial Public Class CPaperClient
                         ' The whole order is recorded as filled at the estimated close, which
                         ' is the net close for a multi-leg order, not at the per-leg fill
                         ' prices.
-                        oOrder.OrderEvent = IOrder.enuOrderEvent.Execution
+                        oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
                         oOrder.QuantityFilled = oOrder.Quantity
                         oOrder.LastPrice = dEstimatedClosePrice
                         oOrder.ExecutionPrice = dEstimatedClosePrice
@@ -288,7 +288,7 @@ Partial Public Class CPaperClient
     ''' needing confirmation also move out of the open confirmations.
     ''' </summary>
     Private Sub RejectOrder(ByVal oOrder As IOrder, ByVal oAccount As IAccount, ByVal sReason As String)
-        oOrder.OrderEvent = IOrder.enuOrderEvent.Rejected
+        oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderRejected
         oOrder.Message = sReason
 
         If oAccount.RequireNotificationConfirmation AndAlso Not oOrder.MultiLeg Then
@@ -305,9 +305,9 @@ Partial Public Class CPaperClient
     ''' time is marked cancelled here; the caller moves it to history.
     ''' </summary>
     Private Function IsOrderWithinTIF(ByVal oOrder As IOrder, ByVal oDailyTP As INSTradePeriodPC) As Boolean
-        If Not moOTUtility.SimMode AndAlso oOrder.TimeInForce = IOrder.enuTimeInForce.Day Then
+        If Not moOTUtility.SimMode AndAlso oOrder.TimeInForce = IOrder.enuTimeInForce.enuDay Then
             If oDailyTP.SessionClose(oOrder.OrderDate, oDailyTP.SessionNumber(oOrder.OrderDate)) < Now Then
-                oOrder.OrderEvent = IOrder.enuOrderEvent.Cancel
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled
                 oOrder.Message = TL("Order cancelled due to expired or out of session time in force '%1'.", "Day")
                 Return False
             End If
@@ -341,7 +341,7 @@ Partial Public Class CPaperClient
 
         ' LimitOnClose waits until its submission date is no later than this bar's close date
         ' and no later than the current clock time.
-        If oOrder.OrderType = IOrder.enuOrderType.LimitOnClose Then
+        If oOrder.OrderType = IOrder.enuOrderType.enuLimitClose Then
             If oOrder.BarSubmittedDate > dCloseDate Then
                 Return False
             End If
@@ -353,7 +353,7 @@ Partial Public Class CPaperClient
                 'special case for stop order placed with estimated stop price for
                 'daily order, we simulate first fill right after order placed.
                 If moOTUtility.SimMode AndAlso _
-                    oOrder.OrderType = IOrder.enuOrderType.EstimatedStop AndAlso oOrder.StopPrice > 0 Then
+                    oOrder.OrderType = IOrder.enuOrderType.enuThru AndAlso oOrder.StopPrice > 0 Then
                     If oOrder.BarSubmittedDate >= dCurrentDate Then
                         Return False
                     Else
@@ -371,9 +371,9 @@ Partial Public Class CPaperClient
             ' leaves bReady False. A multi-leg limit is compared with the net debit, so it is
             ' ready when the limit is at or above the net price.
             Select Case True
-                Case oOrder.OrderType = IOrder.enuOrderType.Market, oOrder.OrderType = IOrder.enuOrderType.EstimatedStop
+                Case oOrder.OrderType = IOrder.enuOrderType.enuMarket, oOrder.OrderType = IOrder.enuOrderType.enuThru
                     bReady = True
-                Case oOrder.OrderType = IOrder.enuOrderType.Limit
+                Case oOrder.OrderType = IOrder.enuOrderType.enuLimit
                     'can not be filled until next price comes out
                     'since we are rejecting order not within session time beforehand.
                     'we don't check trade period here.
@@ -385,14 +385,14 @@ Partial Public Class CPaperClient
             End Select
         Else
             Select Case True
-                Case oOrder.OrderType = IOrder.enuOrderType.Market, oOrder.OrderType = IOrder.enuOrderType.EstimatedStop, _
-                        oOrder.OrderType = IOrder.enuOrderType.LimitOnClose, oOrder.OrderType = IOrder.enuOrderType.FifteenMinuteOpen
+                Case oOrder.OrderType = IOrder.enuOrderType.enuMarket, oOrder.OrderType = IOrder.enuOrderType.enuThru, _
+                        oOrder.OrderType = IOrder.enuOrderType.enuLimitClose, oOrder.OrderType = IOrder.enuOrderType.enuBarOpen
                     bReady = True
-                Case oOrder.OrderType = IOrder.enuOrderType.Limit
+                Case oOrder.OrderType = IOrder.enuOrderType.enuLimit
                     'can not be filled until next price comes out
                     'since we are rejecting order not within session time beforehand.
                     'we don't check trade period here.
-                    If oOrder.OrderAction = IOrder.enuOrderAction.Buy Or oOrder.OrderAction = IOrder.enuOrderAction.BuyToCover Then
+                    If oOrder.OrderAction = IOrder.enuOrderAction.enuBuy Or oOrder.OrderAction = IOrder.enuOrderAction.enuCover Then
                         ' Example: a buy limit at 10.00 on a later bar with a low of 9.95 is
                         ' ready; a sell limit at 10.00 needs a high of at least 10.00.
                         If nOrderRec = nCurrentRec AndAlso Not moOTUtility.SimMode Then
@@ -410,8 +410,8 @@ Partial Public Class CPaperClient
                 ' A sell stop triggers when price falls to it (stop at or above the low); a
                 ' buy stop triggers when price rises to it (stop at or below the high).
                 ' Comparisons allow a 0.00001 tolerance.
-                Case oOrder.OrderType = IOrder.enuOrderType.StopLimit OrElse oOrder.OrderType = IOrder.enuOrderType.Stop
-                    If oOrder.OrderAction = IOrder.enuOrderAction.Sell Or oOrder.OrderAction = IOrder.enuOrderAction.SellShort Then
+                Case oOrder.OrderType = IOrder.enuOrderType.enuStopLimit OrElse oOrder.OrderType = IOrder.enuOrderType.enuStopMarket
+                    If oOrder.OrderAction = IOrder.enuOrderAction.enuSell Or oOrder.OrderAction = IOrder.enuOrderAction.enuSellShort Then
                         If nOrderRec = nCurrentRec AndAlso Not moOTUtility.SimMode Then
                             bReady = CompareDoubles(oOrder.StopPrice, dClosePrice, 0.00001) >= 0
                         Else
@@ -429,8 +429,8 @@ Partial Public Class CPaperClient
             ' A triggered StopLimit becomes a plain Limit order for good, then is checked
             ' again on the same bar as a limit. The recursion ends after one step because the
             ' type is no longer StopLimit.
-            If oOrder.OrderType = IOrder.enuOrderType.StopLimit AndAlso bReady Then
-                oOrder.OrderType = IOrder.enuOrderType.Limit
+            If oOrder.OrderType = IOrder.enuOrderType.enuStopLimit AndAlso bReady Then
+                oOrder.OrderType = IOrder.enuOrderType.enuLimit
                 Return IsOrderReady(oOrder, oTradePeriod, dCurrentDate, nOrderRec, nCurrentRec, dClosePrice, dLowPrice, dHighPrice)
             End If
         End If
@@ -494,7 +494,7 @@ Partial Public Class CPaperClient
             ' A live EstimatedStop filling on its submission bar fills at its stop price, or
             ' at the close when no stop price is set.
             If oOriginalOrder.BarSubmittedDate = dBarDate AndAlso _
-                Not moOTUtility.SimMode AndAlso oOriginalOrder.OrderType = IOrder.enuOrderType.EstimatedStop Then
+                Not moOTUtility.SimMode AndAlso oOriginalOrder.OrderType = IOrder.enuOrderType.enuThru Then
                 If oOriginalOrder.StopPrice <> 0.0# Then
                     dFillPrice = oOriginalOrder.StopPrice
                 Else
@@ -527,9 +527,9 @@ Partial Public Class CPaperClient
 
             'daily orders can't fill until next day in live trading
             If Not moOTUtility.SimMode Then
-                If oOriginalOrder.OrderType = IOrder.enuOrderType.Limit OrElse _
-                    oOriginalOrder.OrderType = IOrder.enuOrderType.StopLimit OrElse _
-                    oOriginalOrder.OrderType = IOrder.enuOrderType.Stop Then
+                If oOriginalOrder.OrderType = IOrder.enuOrderType.enuLimit OrElse _
+                    oOriginalOrder.OrderType = IOrder.enuOrderType.enuStopLimit OrElse _
+                    oOriginalOrder.OrderType = IOrder.enuOrderType.enuStopMarket Then
                     If oOriginalOrder.BarSubmittedDate = dBarDate Then
                         dFillPrice = adClosePrice(nIndex)
                     End If
@@ -581,7 +581,7 @@ Partial Public Class CPaperClient
 
             ' Buy and SellShort open positions; Sell and BuyToCover go through exit
             ' processing.
-            If oOriginalOrder.OrderAction = IOrder.enuOrderAction.Buy Or oOriginalOrder.OrderAction = IOrder.enuOrderAction.SellShort Then
+            If oOriginalOrder.OrderAction = IOrder.enuOrderAction.enuBuy Or oOriginalOrder.OrderAction = IOrder.enuOrderAction.enuSellShort Then
                 'simulate entry order.
                 bSucceed = bSucceed AndAlso _
                     ProcessEntry(oOriginalOrder, _
@@ -636,7 +636,7 @@ Partial Public Class CPaperClient
                 bOrderRouteSupported = bOrderRouteSupported AndAlso osOrderSupport.IsOrderRouteSupported(oMultiLeg.SymbolType, oOrder.OrderType, oOrder.Route)
                 ' Market breadth symbols longer than two characters that end in ".N" (any
                 ' case) are refused.
-                bBreadthSupported = bBreadthSupported AndAlso Not (oMultiLeg.SymbolType = enuSymbolType.MarketBreadth AndAlso Len(oMultiLeg.Symbol) > 2 AndAlso StrComp(Right(oMultiLeg.Symbol, 2), ".N", CompareMethod.Text) = 0)
+                bBreadthSupported = bBreadthSupported AndAlso Not (oMultiLeg.SymbolType = enuSymbolType.enuSymbolTypeIndex AndAlso Len(oMultiLeg.Symbol) > 2 AndAlso StrComp(Right(oMultiLeg.Symbol, 2), ".N", CompareMethod.Text) = 0)
                 oMultiLeg = Nothing
             Next i
         Else
@@ -644,7 +644,7 @@ Partial Public Class CPaperClient
             bOrderActionSupported = osOrderSupport.IsOrderActionSupported(oOrder.SymbolType, oOrder.OrderType, oOrder.OrderAction)
             bOrderTIFSupported = osOrderSupport.IsOrderTIFSupported(oOrder.SymbolType, oOrder.OrderType, oOrder.TimeInForce)
             bOrderRouteSupported = osOrderSupport.IsOrderRouteSupported(oOrder.SymbolType, oOrder.OrderType, oOrder.Route)
-            bBreadthSupported = Not (oOrder.SymbolType = enuSymbolType.MarketBreadth AndAlso Len(oOrder.Symbol) > 2 AndAlso StrComp(Right(oOrder.Symbol, 2), ".N", CompareMethod.Text) = 0)
+            bBreadthSupported = Not (oOrder.SymbolType = enuSymbolType.enuSymbolTypeIndex AndAlso Len(oOrder.Symbol) > 2 AndAlso StrComp(Right(oOrder.Symbol, 2), ".N", CompareMethod.Text) = 0)
         End If
 
         ' When several checks fail, only the first error in this order is reported: breadth,
@@ -796,7 +796,7 @@ Partial Public Class CPaperClient
                 ' submission bar's close as its last price.
                 oOrder.OrderNumber = System.Guid.NewGuid.ToString
                 oOrder.Acknowledged = True
-                oOrder.OrderEvent = IOrder.enuOrderEvent.Acknowledged
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderAcknowleged
                 oOrder.Periodicity = nPeriodicity
                 oOrder.Compression = nTmpPeriodicity
                 oOrder.Token = ""
@@ -838,7 +838,7 @@ Partial Public Class CPaperClient
         moOrderData.Update(oOrder, False)
 
         moNotifyManager.NotifyOrderEvent(Broker,
-                                         CNotificationManager.enuOrderEvent.OrderEdited,
+                                         CNotificationManager.enuOrderEvent.enuOrderSubmitted,
                                          oOrder)
     End Sub
 
@@ -847,7 +847,7 @@ Partial Public Class CPaperClient
         moConfirmationData.Update(oOrder, False)
 
         moNotifyManager.NotifyOrderNotificationEvent(Broker,
-                                         CNotificationManager.enuOrderNotificationEvent.OrderNotificationEdited,
+                                         CNotificationManager.enuOrderNotificationEvent.enuOrderAcknowledged,
                                          oOrder)
     End Sub
 
@@ -860,7 +860,7 @@ Partial Public Class CPaperClient
 
         'fire new order event through notification manager
         moNotifyManager.NotifyOrderEvent(Broker, _
-                                         CNotificationManager.enuOrderEvent.OrderCreated, _
+                                         CNotificationManager.enuOrderEvent.enuOrderAcknowledged, _
                                          oOrder)
     End Sub
 
@@ -869,7 +869,7 @@ Partial Public Class CPaperClient
         mcolOpenConfirmations.AddOrder(oOrder.OrderNumber, oOrder)
 
         moNotifyManager.NotifyOrderNotificationEvent(Broker, _
-                                         CNotificationManager.enuOrderNotificationEvent.OrderNotificationCreated, _
+                                         CNotificationManager.enuOrderNotificationEvent.enuOrderAcknowledged, _
                                          oOrder)
         ' New confirmations also raise the notifications alert.
         moOTUtility.NotificationsAlert(True)
@@ -887,7 +887,7 @@ Partial Public Class CPaperClient
         mcolHistOrders.AddOrder(oNewOrder.OrderNumber, oNewOrder)
 
         moNotifyManager.NotifyOrderEvent(Broker, _
-                                         CNotificationManager.enuOrderEvent.HistoricOrder, _
+                                         CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, _
                                          oNewOrder)
     End Sub
 

@@ -14,7 +14,7 @@ Partial Public Class CPaperClient
         moConfirmationData.Insert(oHistConfirmation, True)
         If Not mcolHistConfirmations.ContainsOrder(oHistConfirmation.OrderNumber) Then
             mcolHistConfirmations.AddOrder(oHistConfirmation.OrderNumber, oHistConfirmation)
-            moNotifyManager.NotifyOrderNotificationEvent(Broker, CNotificationManager.enuOrderNotificationEvent.eAddHistoricalConfirmation, oHistConfirmation)
+            moNotifyManager.NotifyOrderNotificationEvent(Broker, CNotificationManager.enuOrderNotificationEvent.enuOrderHistoryAdded, oHistConfirmation)
         End If
 
     End Sub
@@ -26,7 +26,7 @@ Partial Public Class CPaperClient
 
         ' Only Remove and Cancel events reset the pending quantities on the position. Every other
         ' event just drops the order.
-        If oOrder.OrderEvent = IOrder.enuOrderEvent.eRemove Or oOrder.OrderEvent = IOrder.enuOrderEvent.eCancel Then
+        If oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderRemoved Or oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled Then
             oPositionManager = mcolOpenPositions.Position(oOrder.AccountName, oOrder.UnderlyerSymbol, oOrder.UnderlyerCountry, oOrder.UnderlyerExchange, oOrder.UnderlyerSymbolType)
             If Not oPositionManager Is Nothing Then
                 If oPositionManager.NumActive > 0 Then
@@ -38,7 +38,7 @@ Partial Public Class CPaperClient
                             oPosition.PendingBuyQuantity = 0
                             oPosition.PendingSellQuantity = 0
                             oPosition.CloseableQuantity = oPosition.AggregateQuantity
-                            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.ePositionUpdated)
+                            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdated)
                         Else
                             ' A flat position that existed only because of the pending order is
                             ' closed. Its exit is set equal to its entry, so the closed record
@@ -60,7 +60,7 @@ Partial Public Class CPaperClient
         ' whatever the event type.
         moOrderData.Remove(oOrder, False)
         mcolOpenOrders.RemoveOrder(oOrder.OrderNumber)
-        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eRemoveOpenOrder, oOrder)
+        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
 
     End Sub
 
@@ -68,7 +68,7 @@ Partial Public Class CPaperClient
 
         moConfirmationData.Remove(oOrder, False)
         mcolOpenConfirmations.RemoveOrder(oOrder.OrderNumber)
-        moNotifyManager.NotifyOrderNotificationEvent(Broker, CNotificationManager.enuOrderNotificationEvent.eRemoveOpenConfirmation, oOrder)
+        moNotifyManager.NotifyOrderNotificationEvent(Broker, CNotificationManager.enuOrderNotificationEvent.enuOrderRemoved, oOrder)
         ' The alert is cleared only when no open confirmations and no open notifications remain.
         If mcolOpenConfirmations.NumOrders = 0 AndAlso mcolOpenNotifications.NumNotifications = 0 Then
             moOTUtility.NotificationsAlert(False)
@@ -97,7 +97,7 @@ Partial Public Class CPaperClient
         End If
         oPosition.ManagerID = oPositionManager.ID
 
-        If oOrder.OrderAction = IOrder.enuOrderAction.eBuy Or oOrder.OrderAction = IOrder.enuOrderAction.eBuyToCover Then
+        If oOrder.OrderAction = IOrder.enuOrderAction.enuBuy Or oOrder.OrderAction = IOrder.enuOrderAction.enuCover Then
             ' The pending quantity is set to this order's quantity, replacing any earlier value on
             ' the same side.
             oPosition.PendingBuyQuantity = oOrder.Quantity
@@ -108,9 +108,9 @@ Partial Public Class CPaperClient
         ' Closeable quantity is only adjusted when it is already positive, and Buy and SellShort
         ' leave it unchanged. For example, closeable 100 followed by a Sell of 40 gives 60.
         If oPosition.CloseableQuantity > 0 Then
-            If oOrder.OrderAction = IOrder.enuOrderAction.eBuyToCover Then
+            If oOrder.OrderAction = IOrder.enuOrderAction.enuCover Then
                 oPosition.CloseableQuantity += oOrder.Quantity
-            ElseIf oOrder.OrderAction = IOrder.enuOrderAction.eSell Then
+            ElseIf oOrder.OrderAction = IOrder.enuOrderAction.enuSell Then
                 oPosition.CloseableQuantity -= oOrder.Quantity
             End If
         End If
@@ -178,13 +178,13 @@ Partial Public Class CPaperClient
                             For i = 0 To oPosition.Transactions.Length() - 1
                                 oPosition.CurrentPL += oPosition.Transactions(i).dAmount
                             Next i
-                            If oPosition.SymbolType = enuSymbolType.eFuturesIndexOption OrElse oPosition.SymbolType = enuSymbolType.eForex OrElse oPosition.SymbolType = enuSymbolType.eOption Then
+                            If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                                 oPosition.CurrentPL += CalcMarginBasedOpenPL(oPosition, dPrice, oPosition.AggregateQuantity, moOTUtility, moDataManager)
                             Else
                                 oPosition.CurrentPL += CalcStocksOpenPL(oPosition.AggregateQuantity, dPrice)
                             End If
                             oPosition.CurrentPL = 0
-                            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.ePositionTickUpdate)
+                            UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdatedPL)
                         End If
                     End If
                 Next
@@ -229,7 +229,7 @@ Partial Public Class CPaperClient
 
                     If Not oPosition.AggregateQuantity = 0 And Date.Compare(oPosition.BarEntryDate, dBarDateTime) <= 0 Then
 
-                        If oPosition.SymbolType = enuSymbolType.eOption Then
+                        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             'check if the symbol is expired
                             oOptionContract = oDP.OptionData.GetOptionContract(oPosition.OptionContract.Symbol)
 
@@ -243,11 +243,11 @@ Partial Public Class CPaperClient
                                 dtNextTradeDate = oTradePeriod.NextTradeDate(oDP.Date(nBarNum)).Date
                                 If Date.Compare(dtNextTradeDate, oOptionContract.Contract.ExpirationDate) > 0 Then
 
-                                    oOrders = mcolOpenOrders.OrdersBySymbol(oPosition.AccountName, oPosition.OptionContract.Symbol, sCountry, sExchange, enuSymbolType.eOption)
+                                    oOrders = mcolOpenOrders.OrdersBySymbol(oPosition.AccountName, oPosition.OptionContract.Symbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeOption)
                                     ' If exactly one market-on-close order is already open for
                                     ' this option, nothing is placed. Repeated calls therefore do
                                     ' not stack extra closing orders.
-                                    If oOrders Is Nothing OrElse oOrders.Count <> 1 OrElse oOrders.Item(0).OrderType <> IOrder.enuOrderType.eMarketOnClose Then
+                                    If oOrders Is Nothing OrElse oOrders.Count <> 1 OrElse oOrders.Item(0).OrderType <> IOrder.enuOrderType.enuMarketClose Then
                                         ' If the trade plan cannot be unapplied, the whole routine
                                         ' ends, including every remaining position and account.
                                         If Not moTradePlanManager Is Nothing AndAlso Not moTradePlanManager.UnapplyTradePlan(oPosition.AccountName, sSymbol, sCountry, sExchange, nSymbolType, sError) Then
@@ -260,24 +260,24 @@ Partial Public Class CPaperClient
                                             oPlaceOrderDetails.OptionContract = oOptionContract.Contract
                                             oPlaceOrderDetails.nPeriodicity = .Periodicity
                                             oPlaceOrderDetails.nCompression = .Compression
-                                            oPlaceOrderDetails.nOrderType = IOrder.enuOrderType.eMarketOnClose
-                                            oPlaceOrderDetails.nOrderTIF = IOrder.enuTimeInForce.eOnClose
+                                            oPlaceOrderDetails.nOrderType = IOrder.enuOrderType.enuMarketClose
+                                            oPlaceOrderDetails.nOrderTIF = IOrder.enuTimeInForce.enuDay
                                             oPlaceOrderDetails.sOrderRoute = COrderUtils.DefaultRoute
 
                                             ' A long position is closed with Sell and a short one
                                             ' with BuyToCover. The quantity is always sent as a
                                             ' positive number.
                                             If .AggregateQuantity > 0 Then
-                                                oPlaceOrderDetails.nOrderAction = IOrder.enuOrderAction.eSell
+                                                oPlaceOrderDetails.nOrderAction = IOrder.enuOrderAction.enuSell
                                             Else
-                                                oPlaceOrderDetails.nOrderAction = IOrder.enuOrderAction.eBuyToCover
+                                                oPlaceOrderDetails.nOrderAction = IOrder.enuOrderAction.enuCover
                                             End If
                                             oPlaceOrderDetails.fQuantity = Math.Abs(.AggregateQuantity)
 
                                             ' A failed close is only logged, and the position
                                             ' stays open until the next call.
                                             If Not PlaceOrder(oPlaceOrderDetails, sError, Nothing) Then
-                                                CLogUtils.LogIt(String.Format("The option position for '{0}' could not be closed for the following reason: '{1}'.", .Symbol, sError), CLogUtils.enuLogFrequency.eAlways)
+                                                CLogUtils.LogIt(String.Format("The option position for '{0}' could not be closed for the following reason: '{1}'.", .Symbol, sError), CLogUtils.enuLogFrequency.enuNormal)
                                             End If
                                         End With
                                     End If
@@ -331,21 +331,21 @@ Partial Public Class CPaperClient
 
                         'Update Last Price.
                         oPositionManager = oCurrentPositionManager.Clone
-                        If oSubPosition.SymbolType = enuSymbolType.eOption Then
-                            oOTDataStruct = moDataManager.GetDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.eOption)
+                        If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
+                            oOTDataStruct = moDataManager.GetDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.enuSymbolTypeOption)
                             'if we dont have an OT data object, obtain one - this option is no longer on anyones watch list...
                             If oOTDataStruct Is Nothing Then
-                                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.eOption)
-                                oOTDataStruct = moDataManager.GetDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.eOption)
+                                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.enuSymbolTypeOption)
+                                oOTDataStruct = moDataManager.GetDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.enuSymbolTypeOption)
                             End If
 
                             If Not oOTDataStruct Is Nothing Then
                                 If oSubPosition.AggregateQuantity > 0 Then
                                     ' Long options are valued from the high field and short
                                     ' options from the low field.
-                                    oSubPosition.LastPrice = oOTDataStruct.GetRTFieldDouble(enuField.eHighValue)
+                                    oSubPosition.LastPrice = oOTDataStruct.GetRTFieldDouble(enuField.enuFieldBid)
                                 Else
-                                    oSubPosition.LastPrice = oOTDataStruct.GetRTFieldDouble(enuField.eLowValue)
+                                    oSubPosition.LastPrice = oOTDataStruct.GetRTFieldDouble(enuField.enuFieldAsk)
                                 End If
                             End If
 
@@ -358,7 +358,7 @@ Partial Public Class CPaperClient
                                         oOptionable = goOptionsDataManager.LoadOptionable(.UnderlyerSymbol, .UnderlyerCountry, .UnderlyerExchange, .UnderlyerSymbolType)
 
                                         ' The chain is only fetched or refreshed in eRunCore mode.
-                                        If goGlobals.Mode = enuMode.eRunCore Then
+                                        If goGlobals.Mode = enuMode.REAL_MODE Then
                                             If oOptionable Is Nothing Then
                                                 'if we've not been able to load in the optionable (e.g. UA which does not have option symbol in SN)
                                                 'and we've not got it already, get a REAL chain from MDA
@@ -405,7 +405,7 @@ Partial Public Class CPaperClient
                                 End If
 
                             End If
-                        ElseIf oSubPosition.SymbolType = enuSymbolType.eForex Then
+                        ElseIf oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                             ' Forex is rounded to five decimal places, and every other type to the
                             ' data object's tick size.
                             oSubPosition.LastPrice = COrderUtils.RoundPrice(dBarPrice, 0.00001)
@@ -427,12 +427,12 @@ Partial Public Class CPaperClient
                         If Not moOTUtility.SimMode Then
                             If oSubPosition.AggregateQuantity > 0 Then
                                 'need to retest this because we might go through the interface
-                                dPrice = moDataManager.GetRTFieldValue(oSubPosition.Symbol, oSubPosition.Country, oSubPosition.Exchange, oSubPosition.SymbolType, enuField.eHighValue, True, dRTDateTime)
-                                If oSubPosition.SymbolType = enuSymbolType.eOption AndAlso dPrice = 0 AndAlso Not oOptionContract Is Nothing Then dPrice = oOptionContract.Bid
+                                dPrice = moDataManager.GetRTFieldValue(oSubPosition.Symbol, oSubPosition.Country, oSubPosition.Exchange, oSubPosition.SymbolType, enuField.enuFieldBid, True, dRTDateTime)
+                                If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso dPrice = 0 AndAlso Not oOptionContract Is Nothing Then dPrice = oOptionContract.Bid
                             Else
                                 'need to retest this because we might go through the interface
-                                dPrice = moDataManager.GetRTFieldValue(oSubPosition.Symbol, oSubPosition.Country, oSubPosition.Exchange, oSubPosition.SymbolType, enuField.eLowValue, True, dRTDateTime)
-                                If oSubPosition.SymbolType = enuSymbolType.eOption AndAlso dPrice = 0 AndAlso Not oOptionContract Is Nothing Then dPrice = oOptionContract.Ask
+                                dPrice = moDataManager.GetRTFieldValue(oSubPosition.Symbol, oSubPosition.Country, oSubPosition.Exchange, oSubPosition.SymbolType, enuField.enuFieldAsk, True, dRTDateTime)
+                                If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso dPrice = 0 AndAlso Not oOptionContract Is Nothing Then dPrice = oOptionContract.Ask
                             End If
                             If dPrice <> 0 Then oSubPosition.LastPrice = dPrice
 
@@ -446,7 +446,7 @@ Partial Public Class CPaperClient
 
                         ' Index options, forex and options use the margin-based calculation. Every
                         ' other type is treated as stock.
-                        If oSubPosition.SymbolType = enuSymbolType.eFuturesIndexOption OrElse oSubPosition.SymbolType = enuSymbolType.eForex OrElse oSubPosition.SymbolType = enuSymbolType.eOption Then
+                        If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption OrElse oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeForex OrElse oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 
                             oSubPosition.CurrentPL += CalcMarginBasedOpenPL(oSubPosition, dPrice, oSubPosition.AggregateQuantity, moOTUtility, moDataManager)
                         Else
@@ -458,7 +458,7 @@ Partial Public Class CPaperClient
                         ' manager.
                         If CType(oCurrentPositionManager, IComparable).CompareTo(oPositionManager) <> 0 Then
                             moPositionData.Update(oCurrentPositionManager, False)
-                            UpdateOpenPosition(oSubPosition, CNotificationManager.enuPositionEvent.ePositionTickUpdate)
+                            UpdateOpenPosition(oSubPosition, CNotificationManager.enuPositionEvent.enuPositionUpdatedPL)
                         End If
                     End If
                 Next oSubPosition
@@ -490,13 +490,13 @@ Partial Public Class CPaperClient
 
         If Not oPositionManager.ContainsPosition(oSubPosition.Symbol, oSubPosition.SymbolType) Then
             oPositionManager.AddPosition(oSubPosition)
-            If oSubPosition.SymbolType = enuSymbolType.eOption Then
+            If oSubPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 ' Option positions need their data object so that live prices are available for
                 ' the profit and loss calculation.
-                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.eOption)
+                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oSubPosition.Symbol), oSubPosition.Country, oSubPosition.Exchange, enuSymbolType.enuSymbolTypeOption)
             End If
             moPositionData.Update(oPositionManager, False)
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionOpened, oSubPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
         End If
 
     End Sub
@@ -527,7 +527,7 @@ Partial Public Class CPaperClient
         If oPositionManager.ContainsPosition(oPosition.Symbol, oPosition.SymbolType) Then
             oPositionManager.Position(oPosition.Symbol, oPosition.SymbolType) = oPosition
             moPositionData.Update(oPositionManager, True)
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionUpdatedHistorical, oPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionHistoryUpdated, oPosition)
         End If
     End Sub
 
@@ -547,7 +547,7 @@ Partial Public Class CPaperClient
             oPositionManager.RemovePosition(oPosition)
         Else
             If bNotify Then
-                moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionClosed, oPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionHistoryAdded, oPosition)
 
                 ' The historical manager keeps the open manager's properties but has a new ID and
                 ' holds only the closed position.
@@ -577,7 +577,7 @@ Partial Public Class CPaperClient
         moOTUtility.SetFLPositionValue(oPosition)
 
         If bNotify Then
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionRemoved, oPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionRemoved, oPosition)
         End If
     End Sub
 
@@ -603,7 +603,7 @@ Partial Public Class CPaperClient
                 UpdateAccount(oAccount, False)
             End If
 
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionRemoved, oSubPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
 
             ' The manager is deleted only when it holds no sub-positions at all.
             If oPositionManager.NumPositions = 0 Then
@@ -655,8 +655,8 @@ Partial Public Class CPaperClient
                 oPosition.RealizedPL += oPosition.Transactions(i).dAmount
             Next i
         Else
-            If oPosition.SymbolType = enuSymbolType.eOption Then
-                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oPosition.Symbol), oPosition.Country, oPosition.Exchange, enuSymbolType.eOption)
+            If oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption Then
+                moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oPosition.Symbol), oPosition.Country, oPosition.Exchange, enuSymbolType.enuSymbolTypeOption)
             End If
             ' The profit and loss for the whole manager is recalculated, so the stored
             ' sub-position has current values before they are copied back.
@@ -681,9 +681,9 @@ Partial Public Class CPaperClient
         ' bHistorical selects.
         moPositionData.Insert(oPositionManager, bHistorical)
         If bHistorical Then
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionClosed, oSubPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionHistoryAdded, oSubPosition)
         Else
-            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionOpened, oSubPosition)
+            moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
         End If
 
     End Sub
@@ -717,7 +717,7 @@ Partial Public Class CPaperClient
             mcolHistPositions.RemovePosition(oPositionManager)
         End If
 
-        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionDeleted, oSubPosition)
+        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionHistoryRemoved, oSubPosition)
     End Sub
 
     Private Sub UpdateAllAccounts()

@@ -57,7 +57,7 @@ Partial Public Class CPaperClient
             ' The account is saved and a notification sent only when a recalculated value
             ' differs from the snapshot, or when the caller forces it.
             moAccountData.Update(oAccount)
-            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.AccountUpdated, oAccount)
+            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountUpdated, oAccount)
         End If
     End Sub
 
@@ -106,7 +106,7 @@ Partial Public Class CPaperClient
                 oAccount.CurrentCash = oAccount.OpeningBalance
                 ' This must be the first transaction. The transaction handlers treat index 0
                 ' as the opening balance and read its date.
-                oAccount.AddTransaction(Now, IAccount.enuTransactionType.Deposit, oAccount.OpeningBalance, "Opening balance")
+                oAccount.AddTransaction(Now, IAccount.enuTransactionType.enuDeposit, oAccount.OpeningBalance, "Opening balance")
 
                 '******************************************
 
@@ -116,7 +116,7 @@ Partial Public Class CPaperClient
                 'Add to our Account collection...
                 mcolAccounts.AddAccount(oAccount.AccountName, oAccount)
 
-                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.AccountAdded, oAccount)
+                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountAdded, oAccount)
 
             End If
 
@@ -180,7 +180,7 @@ Partial Public Class CPaperClient
                         oIni.Dispose()
                     End If
                     'Notify the account manager...also causes the BP label to update on the order ticket..
-                    moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.AccountUpdated, oAccount)
+                    moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountUpdated, oAccount)
                     SetDefaultAccount(sAccountName)
                     Exit For
                 End If
@@ -251,11 +251,11 @@ Partial Public Class CPaperClient
                     '************************************************
                     'PAPERTRADE:Adjust our current 'bank balance' for our new transaction type...
                     Select Case typTrans.nTransType
-                        Case IAccount.enuTransactionType.Deposit
+                        Case IAccount.enuTransactionType.enuDeposit
                             ' Deposits add to cash, while withdrawals and debits subtract.
                             ' Other transaction types are recorded without changing cash.
                             oAccount.CurrentCash += typTrans.dAmount
-                        Case IAccount.enuTransactionType.Withdrawal, IAccount.enuTransactionType.Debit
+                        Case IAccount.enuTransactionType.enuWithdrawal, IAccount.enuTransactionType.enuFee
                             oAccount.CurrentCash -= typTrans.dAmount
                     End Select
                     'PAPERTRADE:Add the transaction...
@@ -286,12 +286,12 @@ Partial Public Class CPaperClient
                 '************************************************
                 'PAPERTRADE:Adjust our current 'bank balance' accordingly...
                 Select Case oAccount.Transactions(nTransactionNumber).nTransType
-                    Case IAccount.enuTransactionType.Deposit
+                    Case IAccount.enuTransactionType.enuDeposit
                         ' This reverses the effect the transaction had when it was added, e.g.
                         ' deleting a 500 deposit lowers cash by 500. It must run before
                         ' DeleteTransaction, which removes the values it reads.
                         oAccount.CurrentCash -= oAccount.Transactions(nTransactionNumber).dAmount
-                    Case IAccount.enuTransactionType.Withdrawal, IAccount.enuTransactionType.Debit
+                    Case IAccount.enuTransactionType.enuWithdrawal, IAccount.enuTransactionType.enuFee
                         oAccount.CurrentCash += oAccount.Transactions(nTransactionNumber).dAmount
                 End Select
                 'PAPERTRADE:Remove the appropriate transaction information...
@@ -363,18 +363,18 @@ Partial Public Class CPaperClient
                         ' so the order of the two blocks does not change the result. Only
                         ' Deposit, Withdrawal and Debit move cash; any other type leaves it as
                         ' it is on both sides.
-                        Case IAccount.enuTransactionType.Deposit
+                        Case IAccount.enuTransactionType.enuDeposit
                             oAccount.CurrentCash += typTrans.dAmount
-                        Case IAccount.enuTransactionType.Withdrawal, IAccount.enuTransactionType.Debit
+                        Case IAccount.enuTransactionType.enuWithdrawal, IAccount.enuTransactionType.enuFee
                             oAccount.CurrentCash -= typTrans.dAmount
                     End Select
 
                     'Revert the old transaction amounts before committing the new values...
                     With oAccount.Transactions(nTransactionNumber)
                         Select Case .nTransType
-                            Case IAccount.enuTransactionType.Deposit
+                            Case IAccount.enuTransactionType.enuDeposit
                                 oAccount.CurrentCash -= .dAmount
-                            Case IAccount.enuTransactionType.Withdrawal, IAccount.enuTransactionType.Debit
+                            Case IAccount.enuTransactionType.enuWithdrawal, IAccount.enuTransactionType.enuFee
                                 oAccount.CurrentCash += .dAmount
                         End Select
                     End With
@@ -406,7 +406,7 @@ Partial Public Class CPaperClient
             For Each oOrder In oOrders
                 ' The user-cancel event is set before CancelOrder so the cancellation carries
                 ' that reason.
-                oOrder.OrderEvent = IOrder.enuOrderEvent.CanceledByUser
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled
                 CancelOrder(oOrder.OrderNumber, sErrorMsg)
             Next oOrder
 
@@ -449,7 +449,7 @@ Partial Public Class CPaperClient
                     oOrder.Compression = nCompression
                     oOrder.Token = ""
                     'Now check if we successfully got option structure from the symbol info...
-                    If oTriadSymbol.SymbolType = enuSymbolType.Option Then
+                    If oTriadSymbol.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         'Determine if we managed to parse our option symbol...
                         If ParseOptionSymbol(oTriadSymbol.Symbol, bOption, sBuildSymbol, dtExpDate, dStrike) = True Then
                             'Get the security stock symbol info...
@@ -573,7 +573,7 @@ Partial Public Class CPaperClient
             If mcolOpenOrders.ContainsOrder(sOrderNumber) = True Then
                 oOrder = mcolOpenOrders.Order(sOrderNumber)
                 ' Only open orders can be cancelled. Unknown numbers are ignored.
-                oOrder.OrderEvent = IOrder.enuOrderEvent.CanceledByUser
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled
                 CancelOrder(sOrderNumber, sErrorMsg)
             End If
         Catch oEx As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
@@ -597,7 +597,7 @@ Partial Public Class CPaperClient
                 ' removed object is passed to the notification.
                 moOrderData.Remove(oOrder, True)
                 mcolHistOrders.RemoveOrder(oOrder.OrderNumber)
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.OrderDeleted, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderHistoryDeleted, oOrder)
             End If
 
         Catch oEx As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)

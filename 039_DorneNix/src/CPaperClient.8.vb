@@ -72,7 +72,7 @@ Partial Public Class CPaperClient
                     RemovePositionValueFromAccount(oPositionOld, oAccount) '2.0.52
                     oPositionOld.CopyProperties(oPosition)
                     UpdatePositionsPL(oPositionOld.UnderlyerSymbol, oPositionOld.UnderlyerCountry, oPositionOld.UnderlyerExchange, oPositionOld.UnderlyerSymbolType) '2.0.52
-                    UpdateOpenPosition(oPositionOld, CNotificationManager.enuPositionEvent.PositionModified)
+                    UpdateOpenPosition(oPositionOld, CNotificationManager.enuPositionEvent.enuPositionUpdated)
 
                     ' The position value has to be refreshed before it is added back to the
                     ' account, so the account gets the edited figure.
@@ -171,12 +171,12 @@ Partial Public Class CPaperClient
                     ' its absolute value. Example: -200 gives BuyToCover 200, and 150 gives Sell
                     ' 150.
                     If oPosition.CloseableQuantity > 0 Then
-                        pordDetails.nOrderAction = IOrder.enuOrderAction.Sell
+                        pordDetails.nOrderAction = IOrder.enuOrderAction.enuSell
                     Else
-                        pordDetails.nOrderAction = IOrder.enuOrderAction.BuyToCover
+                        pordDetails.nOrderAction = IOrder.enuOrderAction.enuCover
                     End If
-                    pordDetails.nOrderType = IOrder.enuOrderType.MarketOnClose
-                    pordDetails.nOrderTIF = IOrder.enuTimeInForce.GoodUntilCancelled
+                    pordDetails.nOrderType = IOrder.enuOrderType.enuMarketClose
+                    pordDetails.nOrderTIF = IOrder.enuTimeInForce.enuGTC
                     pordDetails.sOrderRoute = COrderUtils.DefaultRoute
                     pordDetails.fQuantity = Math.Abs(oPosition.CloseableQuantity) '2.0.76
 
@@ -208,7 +208,7 @@ Partial Public Class CPaperClient
 
                     ' Marking the order as a final fill at the entered price makes it execute at
                     ' once through ProcessExit instead of waiting as an open order.
-                    oOrder.OrderEvent = IOrder.enuOrderEvent.FinalFill
+                    oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
                     oOrder.LastPrice = oPosition.ExitPrice
                     oOrder.ExecutionPrice = oPosition.ExitPrice
                     oOrder.ExecutionDate = oPosition.ExitDate
@@ -447,7 +447,7 @@ Partial Public Class CPaperClient
 
                     ' Only Buy and SellShort open positions. Every other action is processed as an
                     ' exit.
-                    If oOrder.OrderAction = IOrder.enuOrderAction.Buy Or oOrder.OrderAction = IOrder.enuOrderAction.SellShort Then
+                    If oOrder.OrderAction = IOrder.enuOrderAction.enuBuy Or oOrder.OrderAction = IOrder.enuOrderAction.enuSellShort Then
                         ProcessEntry(oOrder, oDP.ProfitData, oDP, nBar, oOrder.ExecutionPrice, True)
                     Else
                         ProcessExit(oOrder, oDP.ProfitData, oDP, nBar, oOrder.ExecutionPrice)
@@ -476,7 +476,7 @@ Partial Public Class CPaperClient
             ' order is removed from the store and the collection.
             oOrder = mcolHistConfirmations.Order(sOrderNumber)
             If Not oOrder Is Nothing Then
-                moNotifyManager.NotifyOrderNotificationEvent(Me.Broker, CNotificationManager.enuOrderNotificationEvent.CancelNotification, oOrder)
+                moNotifyManager.NotifyOrderNotificationEvent(Me.Broker, CNotificationManager.enuOrderNotificationEvent.enuOrderHistoryDeleted, oOrder)
                 moConfirmationData.Remove(oOrder, True)
                 mcolHistConfirmations.RemoveOrder(sOrderNumber)
             End If
@@ -595,7 +595,7 @@ Partial Public Class CPaperClient
                     ' 0.5, and a null value becomes 0.
                     oAcct.Margin = CDbl(ScreenForNull(rs.Fields("Margin Percent").Value, 0)) / 100
 
-                    oAcct.TaxType = IAccount.enuTaxType.Taxable
+                    oAcct.TaxType = IAccount.enuTaxType.enuTaxable
                     oComms = InitializeCommissions()
                     oAcct.Commissions.SetCommissions(oComms)
 
@@ -606,7 +606,7 @@ Partial Public Class CPaperClient
                     If oAcct.AccountName.Length > 0 Then
                         moAccountData.Add(oAcct)
                         mcolAccounts.AddAccount(oAcct.AccountName, oAcct)
-                        moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.AddAccount, oAcct)
+                        moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountAdded, oAcct)
                     End If
                 End If
             End If

@@ -76,17 +76,17 @@ Partial Public Class CPaperClient
             oNewPos.LastPrice = oNewPos.EntryPrice
             oNewPos.CurrentCommission = ScreenForNull(oRS.Fields("Opening Commission").Value, 0)
             oNewPos.RealizedPL = ScreenForNull(oRS.Fields("Gain/Loss").Value, 0)
-            oNewPos.Periodicity = enuPeriodicity.DAILY
+            oNewPos.Periodicity = enuPeriodicity.enuPeriodDaily
             oNewPos.Compression = 1
 
             'Portfolio3:0.9 and later have orders instead of trades,
             'Portfolio3:0.5 had buy orders marked as 2=Buy
             'Both Folio3.0.5 and later convert to buy orders of 1 and sell order of 3
             If nOrderType = 1 Then
-                eEntryOrderType = IOrder.enuOrderAction.BUY
+                eEntryOrderType = IOrder.enuOrderAction.enuBuy
                 oNewPos.AggregateQuantity = fQuantity
             Else
-                eEntryOrderType = IOrder.enuOrderAction.SELL
+                eEntryOrderType = IOrder.enuOrderAction.enuSell
                 ' Any position type other than 1 is taken as a short, so the quantity is stored
                 ' negative.
                 oNewPos.AggregateQuantity = -fQuantity
@@ -96,7 +96,7 @@ Partial Public Class CPaperClient
             ' commission gives -10*100-5 = -1005. A short of 100 at 10 gives +1000-5 = 995.
             dAccountCash = -oNewPos.EntryPrice * oNewPos.AggregateQuantity - oNewPos.CurrentCommission
 
-            oNewPos.AddTransaction("", oNewPos.EntryDate, eEntryOrderType, IOrder.enuOrderType.MARKET_ORDER, _
+            oNewPos.AddTransaction("", oNewPos.EntryDate, eEntryOrderType, IOrder.enuOrderType.enuMarket, _
                                    False, oNewPos.AggregateQuantity, oNewPos.EntryPrice, oNewPos.CurrentCommission, 0, dAccountCash)
 
             bFound = mcolOpenPositions.ContainsPosition(sAccountName, oNewPos.Symbol, _
@@ -158,9 +158,9 @@ Partial Public Class CPaperClient
             sAccountName = ScreenForNull(oRS.Fields("Account Name").Value, "")
             nOrderType = ScreenForNull(oRS.Fields("Position Type").Value, 0)
 
-            eEntryOrderType = IIf(nOrderType = 1, IOrder.enuOrderAction.BUY, IOrder.enuOrderAction.SELL)
+            eEntryOrderType = IIf(nOrderType = 1, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell)
             ' A BUY entry is paired with a SHORT exit and a SELL entry with a BUY_TO_COVER exit.
-            eExitOrderType = IIf(eEntryOrderType = IOrder.enuOrderAction.BUY, IOrder.enuOrderAction.SHORT, IOrder.enuOrderAction.BUY_TO_COVER)
+            eExitOrderType = IIf(eEntryOrderType = IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover)
 
             oNewPos.AccountName = sAccountName
 
@@ -177,12 +177,12 @@ Partial Public Class CPaperClient
                 ' Used when the symbol is not found: a stock on NYSE with margin and price factor
                 ' 1.
                 oNewPos.Exchange = "NYSE"
-                oNewPos.SymbolType = enuSymbolType.STOCK
+                oNewPos.SymbolType = enuSymbolType.enuSymbolTypeStock
                 oNewPos.Margin = 1
                 oNewPos.PriceFactor = 1
             End If
 
-            oNewPos.Periodicity = enuPeriodicity.DAILY
+            oNewPos.Periodicity = enuPeriodicity.enuPeriodDaily
             oNewPos.Compression = 1
 
             oNewPos.EntryDate = ScreenForNull(oRS.Fields("Opening Date").Value, #1/1/1970#)
@@ -198,7 +198,7 @@ Partial Public Class CPaperClient
             'Portfolio3:0.9 and later have orders instead of trades,
             'Portfolio3:0.5 had buy orders marked as 2=Buy
             'Both Folio3.0.5 and later convert to buy orders of 1 and sell order of 3
-            If eEntryOrderType = IOrder.enuOrderAction.SELL Then
+            If eEntryOrderType = IOrder.enuOrderAction.enuSell Then
                 ' A short entry carries a negative quantity. For a long, the exit quantity is made
                 ' negative instead, so entry and exit always have opposite signs.
                 fEntryQuantity = -fEntryQuantity
@@ -216,9 +216,9 @@ Partial Public Class CPaperClient
                 dAccountCash = -oNewPos.EntryPrice * fEntryQuantity - fEntryCommission
                 dExitCash = -oNewPos.ExitPrice * fExitQuanitity - fExitCommission
 
-                oNewPos.AddTransaction("", oNewPos.EntryDate, eEntryOrderType, IOrder.enuOrderType.MARKET_ORDER, _
+                oNewPos.AddTransaction("", oNewPos.EntryDate, eEntryOrderType, IOrder.enuOrderType.enuMarket, _
                                        False, fEntryQuantity, oNewPos.EntryPrice, fEntryCommission, 0, dAccountCash)
-                oNewPos.AddTransaction("", oNewPos.ExitDate, eExitOrderType, IOrder.enuOrderType.MARKET_ORDER, _
+                oNewPos.AddTransaction("", oNewPos.ExitDate, eExitOrderType, IOrder.enuOrderType.enuMarket, _
                                        False, fExitQuanitity, oNewPos.ExitPrice, fExitCommission, 0, dExitCash)
 
                 AddPosition(oNewPos, True, True)
@@ -275,15 +275,15 @@ Partial Public Class CPaperClient
             'Note that in Portfolio the cash and commission was separate but
             'in this program they are combined, need to merge them
             If dCashIn <> 0 Then
-                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.CASH_IN, dCashIn, sMemo)
+                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.enuDeposit, dCashIn, sMemo)
             End If
             If dCashOut <> 0 Then
                 ' Cash out and commission are stored as positive amounts and are entered into the
                 ' account as negatives.
-                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.CASH_OUT, -dCashOut, sMemo)
+                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.enuWithdrawal, -dCashOut, sMemo)
             End If
             If dComm <> 0 Then
-                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.COMMISSION, -dComm, sMemo)
+                oAccount.AddTransaction(dDate, IAccount.enuTransactionType.enuFee, -dComm, sMemo)
             End If
 
             dAccCashIn += dCashIn
@@ -370,8 +370,8 @@ Partial Public Class CPaperClient
             End If
         End If
 
-        If nOrderType <> IOrder.enuOrderType.MOC_ORDER And _
-                nOrderType <> IOrder.enuOrderType.LOC_ORDER Then
+        If nOrderType <> IOrder.enuOrderType.enuMarketClose And _
+                nOrderType <> IOrder.enuOrderType.enuLimitClose Then
             If moOTUtility.SimMode() Then
 
                 'PortfolioPro:11
@@ -380,7 +380,7 @@ Partial Public Class CPaperClient
                 'If you place a market order at the end of the day the next day it will be executed
                 'on close since that's the earliest order it may be accepted. In simulation you
                 'may decided to buy/sell on the current day at the close
-                If nOrderType = IOrder.enuOrderType.MARKET_ORDER And _
+                If nOrderType = IOrder.enuOrderType.enuMarket And _
                     dStopPrice > 0 Then
                     ' In simulation a market order with a stop price above 0 is priced on the
                     ' current bar. Every other order is priced on the delivery date.
@@ -402,9 +402,9 @@ Partial Public Class CPaperClient
         Else
 
             ' LOC orders are priced at the close date and MOC orders at the delivery date.
-            If nOrderType = IOrder.enuOrderType.LOC_ORDER Then
+            If nOrderType = IOrder.enuOrderType.enuLimitClose Then
                 dBarDate = dCloseDate
-            ElseIf nOrderType = IOrder.enuOrderType.MOC_ORDER Then
+            ElseIf nOrderType = IOrder.enuOrderType.enuMarketClose Then
                 dBarDate = dDeliveryDate
             End If
 
@@ -425,13 +425,13 @@ Partial Public Class CPaperClient
             .MinCommissionEnabled = False
             .IncrementalCommissionEnabled = False
             .CommissionStocks = 0.01
-            .CommissionTypeStocks = enuCalculationMethod.PER_SHARE
-            .CommissionReferenceStocks = enuCommissionReference.NONE
+            .CommissionTypeStocks = enuCalculationMethod.enuCalculationMethodNet
+            .CommissionReferenceStocks = enuCommissionReference.enuShareContract
             .CommissionFunds = 0
-            .CommissionTypeFunds = enuCalculationMethod.PER_SHARE
+            .CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
             .CommissionFutures = 2
-            .CommissionTypeFunds = enuCalculationMethod.PER_SHARE
-            .CommissionReferenceFutures = enuCommissionReference.NONE
+            .CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
+            .CommissionReferenceFutures = enuCommissionReference.enuShareContract
             .CommissionOptionsPerContract = 0.05
             .CommissionOptionsPerTrade = 0
         End With
@@ -448,7 +448,7 @@ Partial Public Class CPaperClient
         oAccount.CurrentCash = oAccount.CurrentCash - oPosition.CurrentPL
 
         ' Futures and futures options tie up margin per contract, not the full price.
-        If oPosition.SymbolType = enuSymbolType.FUTURES_CONTRACT OrElse oPosition.SymbolType = enuSymbolType.FUTURES_OPTION Then
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption Then
             dCostCash = -oPosition.Margin * oPosition.AggregateQuantity
         Else
             dCostCash = -oPosition.LastPrice * oPosition.AggregateQuantity
@@ -468,7 +468,7 @@ Partial Public Class CPaperClient
         'How much to add to current cash is the amount allocated to the trade plus the current P/L off of the plan
         oAccount.CurrentCash = oAccount.CurrentCash + oPosition.CurrentPL
 
-        If oPosition.SymbolType = enuSymbolType.FUTURES_CONTRACT OrElse oPosition.SymbolType = enuSymbolType.FUTURES_OPTION Then
+        If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oPosition.SymbolType = enuSymbolType.enuSymbolTypeFutureOption Then
             dCostCash = -oPosition.Margin * oPosition.AggregateQuantity
         Else
             'Note there's really no way to find the cost in a position considered closed if all the

@@ -8,7 +8,6 @@ Imports VelnoMex.CDBUtils
 Imports VTTradePlanEngine110.CAnalyzer
 Imports VTTradePlanEngine110.CAccountManager
 Imports VTTradePlanEngine110.CFulcrumManager
-Imports ZenveLor.IPosition
 
 Partial Public Class CPaperClient
     Implements ZenveLor.IBrokerClient  'IBrokerServer
@@ -152,10 +151,10 @@ Partial Public Class CPaperClient
             moDataManager.NotifyTicks(oPositionMgr.Symbol, oPositionMgr.Country, oPositionMgr.Exchange, oPositionMgr.SymbolType, Me)
 
             For Each oPosition In oPositionMgr.Positions
-                If oPosition.SymbolType = ZenveLor.enuSymbolType.Option Then
+                If oPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                     ' Option positions keep their symbol in OSI form. It is converted before
                     ' requesting the option's data object.
-                    moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oPosition.Symbol), oPosition.Country, oPosition.Exchange, ZenveLor.enuSymbolType.Option)
+                    moDataManager.ObtainDataObject(OptionSymbolOSIToDalriza(oPosition.Symbol), oPosition.Country, oPosition.Exchange, ZenveLor.enuSymbolType.enuSymbolTypeOption)
                 End If
                 moOTUtility.SetFLPositionValue(oPosition)
             Next
@@ -224,8 +223,8 @@ Partial Public Class CPaperClient
         'Advise of the Order Notification Events
         moNotifyManager.AdviseOrderNotificationEvents(Broker, moNotifyConfirm, msOrderNotifyOrderHandle)
 
-        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerStatus, mbConnected, False)
-        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerLoginStatus, mbConnected, False)
+        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, mbConnected, False)
+        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.enuLogon, mbConnected, False)
 
         'Set the current Account
         If mcolAccounts.NumAccounts > 0 Then
@@ -247,7 +246,7 @@ Partial Public Class CPaperClient
         Return mbConnected
     End Function
 
-    Private Function IBrokerClient_Disconnect() As Boolean Implements ZenveLor.IBrokerClient.Disconnect
+    Private Function Disconnect() As Boolean Implements ZenveLor.IBrokerClient.Disconnect
 
         ' Every member is null-checked before use except moOTUtility and moNotifyManager, so this
         ' can run before the first Connect as long as those two are set.
@@ -325,7 +324,7 @@ Partial Public Class CPaperClient
         mbConnected = False
 
         ' The disconnect event always carries True, and the method always returns True.
-        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerDisconnected, True, False)
+        moNotifyManager.NotifyBrokerEvent(Broker, Broker, SyvaNo.CNotificationManager.enuBrokerEvent.enuDisconnect, True, False)
         Return True
     End Function
 
@@ -343,7 +342,7 @@ Partial Public Class CPaperClient
         End If
     End Sub
 
-    Private Sub IBrokerClient_ShowAccountInfo() Implements ZenveLor.IBrokerClient.ShowAccountInfo
+    Private Sub ShowAccountInfo() Implements ZenveLor.IBrokerClient.ShowAccountInfo
 
         ' moNSManager exists only between Connect and Disconnect, so the connected flag guards
         ' against using it when it is Nothing.
@@ -354,7 +353,7 @@ Partial Public Class CPaperClient
         moNSManager.BringToFront()
     End Sub
 
-    Private Sub IBrokerClient_ShowPositionInfo() Implements ZenveLor.IBrokerClient.ShowPositionInfo
+    Private Sub ShowPositionInfo() Implements ZenveLor.IBrokerClient.ShowPositionInfo
 
         If Not mbConnected Then Exit Sub
 
@@ -363,7 +362,7 @@ Partial Public Class CPaperClient
         moNSManager.BringToFront()
     End Sub
 
-    Private Sub IBrokerClient_ShowOrderInfo() Implements ZenveLor.IBrokerClient.ShowOrderInfo
+    Private Sub ShowOrderInfo() Implements ZenveLor.IBrokerClient.ShowOrderInfo
 
         If Not mbConnected Then Exit Sub
 
@@ -372,7 +371,7 @@ Partial Public Class CPaperClient
         moNSManager.BringToFront()
     End Sub
 
-    Private Sub IBrokerClient_ShowNotifications() Implements ZenveLor.IBrokerClient.ShowNotifications
+    Private Sub ShowNotifications() Implements ZenveLor.IBrokerClient.ShowNotifications
 
         ' This guard checks the window itself rather than the connected flag. Opening it also
         ' clears the alert light.
@@ -388,7 +387,7 @@ Partial Public Class CPaperClient
 
     End Function
 
-    Private Function IBrokerClient_OrderSupport() As ZenveLor.IOrderSupport Implements ZenveLor.IBrokerClient.OrderSupport
+    Private Function OrderSupport() As ZenveLor.IOrderSupport Implements ZenveLor.IBrokerClient.OrderSupport
         Dim oOrderSupport As ZenveLor.IOrderSupport
         Dim oAccount As ZenveLor.IAccount
 
@@ -409,7 +408,7 @@ Partial Public Class CPaperClient
         Return oOrderSupport
     End Function
 
-    Private Function IBrokerClient_CancelOrder(ByVal sOrderNumber As String, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrder
+    Private Function CancelOrder(ByVal sOrderNumber As String, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrder
         Dim oOrder As ZenveLor.IOrder
 
         ' Open orders are checked first, then open confirmations. Only orders that are not already
@@ -417,20 +416,20 @@ Partial Public Class CPaperClient
         ' True.
         If mcolOpenOrders.ContainsOrder(sOrderNumber) Then
             oOrder = mcolOpenOrders.Order(sOrderNumber)
-            If Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Filled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Cancelled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Rejected Then
-                oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Cancelled
+            If Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderRejected Then
+                oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
                 ' The order is added to history before it is removed from the open list.
                 AddHistOrder(oOrder)
                 RemoveOpenOrder(oOrder)
             End If
         ElseIf mcolOpenConfirmations.ContainsOrder(sOrderNumber) Then
             oOrder = mcolOpenConfirmations.Order(sOrderNumber)
-            If Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Filled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Cancelled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Rejected Then
-                oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.Cancelled
+            If Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled And Not oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderRejected Then
+                oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
                 AddHistOrder(oOrder)
                 RemoveOpenConfirmation(oOrder)
                 ' Only the confirmation path sends the Cancelled order event from this method.
-                moNotifyManager.NotifyOrderEvent(Broker, SyvaNo.CNotificationManager.enuOrderEvent.Cancelled, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
 
             End If
         Else
@@ -441,7 +440,7 @@ Partial Public Class CPaperClient
         Return True
     End Function
 
-    Private Function IBrokerClient_CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrders
+    Private Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrders
 
         Dim oTest As ZenveLor.IOrder
         Dim bSuccess As Boolean = True
@@ -449,7 +448,7 @@ Partial Public Class CPaperClient
         For Each oTest In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
             ' Only orders whose event value is at or below Partial are cancelled. This relies on
             ' the enum placing all active states no higher than Partial.
-            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.Partial Then
+            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bSuccess = bSuccess And CancelOrder(oTest.OrderNumber, sError)
                 ' The first failed cancel stops the loop, and the remaining matching orders and
                 ' confirmations are left open.
@@ -460,7 +459,7 @@ Partial Public Class CPaperClient
         Next
 
         For Each oTest In mcolOpenConfirmations.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.Partial Then
+            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bSuccess = bSuccess And CancelOrder(oTest.OrderNumber, sError)
                 If Not bSuccess Then
                     Return False
@@ -475,13 +474,13 @@ Partial Public Class CPaperClient
     ''' This overload matches on account, symbol and country only, so orders on every exchange and
     ''' symbol type for that symbol are cancelled.
     ''' </summary>
-    Private Function IBrokerClient_CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrders
+    Private Function CancelOrders(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CancelOrders
 
         Dim oTest As ZenveLor.IOrder
         Dim bSuccess As Boolean = True
 
         For Each oTest In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry)
-            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.Partial Then
+            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bSuccess = bSuccess And CancelOrder(oTest.OrderNumber, sError)
                 If Not bSuccess Then
                     Return False
@@ -490,7 +489,7 @@ Partial Public Class CPaperClient
         Next
 
         For Each oTest In mcolOpenConfirmations.OrdersBySymbol(sAccountName, sSymbol, sCountry)
-            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.Partial Then
+            If oTest.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bSuccess = bSuccess And CancelOrder(oTest.OrderNumber, sError)
                 If Not bSuccess Then
                     Return False

@@ -49,7 +49,7 @@ Public Class CPatternManager
     Private mnAssistantVisibility As CPatternPlotManager.enuPatternVisibility
     Private mnPatternVisibility As CPatternPlotManager.enuPatternVisibility
     Private mnNumPatternsEnabled As Integer
-    Private mnRightEdge As Integer
+    Private mnRightEdge As Integer = 5
     Private mnPivotTerm As enuTerm
     Private mbDisplayForming As Boolean
     Private mnAssistantTextColor As Integer

@@ -1,10 +1,4 @@
 ' TEMPORARY - delete
-Namespace Global.MicroPred
-    Public Class clsNetwork
-    End Class
-End Namespace
-Public Interface INSOptimize
-End Interface
 Public Structure TypeSymbolFilter
     Dim x As Integer
 End Structure

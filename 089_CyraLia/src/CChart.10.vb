@@ -94,7 +94,7 @@ Partial Public Class CChart
 			'Ensure that all necessary blank charts are added to the collection
 			For Each oPlot In mcolPlots
 				'Is there a system plot defined without a plottable interface?
-				If oPlot.GetChild Is Nothing And (oPlot.PlotType = enuPlotType.Analysis Or oPlot.PlotType = enuPlotType.TOSC Or oPlot.PlotType = enuPlotType.Candles) Then
+				If oPlot.GetChild Is Nothing And (oPlot.PlotType = enuPlotType.enuPlotTypeSystem Or oPlot.PlotType = enuPlotType.enuPlotTypeIndicator Or oPlot.PlotType = enuPlotType.enuPlotTypePatterns) Then
 					'These plot types without plot objects need to be added to the collection
 					oTemplateCollection.Add(oPlot.PlotType)
 				End If
@@ -294,15 +294,15 @@ Partial Public Class CChart
 	End Sub
 
 	Private Sub SetWEMousePointer()
-		SetMousePointer(enuMousePointers.nWEMousePtr)
+		SetMousePointer(enuMousePointers.enuSizeWE)
 	End Sub
 
 	Private Sub SetNSMousePointer()
-		SetMousePointer(enuMousePointers.nNSMousePtr)
+		SetMousePointer(enuMousePointers.enuSizeNS)
 	End Sub
 
 	Private Sub SetDefaultMousePointer()
-		SetMousePointer(enuMousePointers.nDefaultMousePtr)
+		SetMousePointer(enuMousePointers.enuDefault)
 	End Sub
 
 	Private Sub UpdateMousePointer(ByVal nButton As enuMouseButtons, ByVal bEventHandled As Boolean, ByVal fX As Single, ByVal fY As Single)
@@ -311,9 +311,9 @@ Partial Public Class CChart
 		Select Case nButton
 			' Button presses leave the pointer as it is; only moves and unknown buttons change
 			' it.
-			Case enuMouseButtons.nLeftMouseButton   'this event is before the MouseDown has been processed, so we don't know WHICH button is actually down
-			Case enuMouseButtons.nRightMouseButton
-			Case enuMouseButtons.nMouseNoButton			 'mouseMove
+			Case enuMouseButtons.enuLeftButton   'this event is before the MouseDown has been processed, so we don't know WHICH button is actually down
+			Case enuMouseButtons.enuRightButton
+			Case enuMouseButtons.enuNoButton			 'mouseMove
 
 				' Checks run in order and the first match wins: dates area, margin sizing,
 				' price scale, then pane borders.
@@ -332,7 +332,7 @@ Partial Public Class CChart
 					SetDefaultMousePointer()
 				End If
 
-			Case enuMouseButtons.nMiddleMouseButton
+			Case enuMouseButtons.enuMiddleButton
 			Case Else
 				SetDefaultMousePointer()
 		End Select
@@ -408,7 +408,7 @@ Partial Public Class CChart
 		' while looping over it would break the loop.
 		For Each oGraph In mcolGraphs
 			If IsPersistentGraph(oGraph.Type) Then
-				If nPlotArea = oGraph.GraphScale Or nPlotArea = enuPCDChartZone.All Then
+				If nPlotArea = oGraph.GraphScale Or nPlotArea = enuPCDChartZone.enuChartZoneNone Then
 					cGraphsToDelete.Add(oGraph)
 					bGraphDeleted = True
 				End If
@@ -433,13 +433,13 @@ Partial Public Class CChart
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			' Only allow persistent graphs to be in the chart stacking
-			If nPlotArea < enuPCDChartZone.Price OrElse nPlotArea > enuPCDChartZone.Table Then
+			If nPlotArea < enuPCDChartZone.enuChartZonePricePlot OrElse nPlotArea > enuPCDChartZone.enuChartZoneChevron Then
 				Return False
 			End If
 
 			For Each oGraph As IOTGraph In mcolGraphs
 				If IsPersistentGraph(oGraph.Type) Then
-					If nPlotArea = oGraph.GraphScale Or nPlotArea = enuPCDChartZone.All Then
+					If nPlotArea = oGraph.GraphScale Or nPlotArea = enuPCDChartZone.enuChartZoneNone Then
 						Return True
 					End If
 				End If

@@ -94,9 +94,9 @@ Partial Public Class CChart
         nPixelHeightSignalArea = TIIf(mbSignalsVisible, 14, 0)
         ' Each enabled Fibonacci term adds a 12-unit column. nLeft, nRight and nTop belong to
         ' the short, medium and long terms, not to sides.
-        nLeft = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuShort), 12 * mfOnePixelSizeX, 0)
-        nRight = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuMedium), 12 * mfOnePixelSizeX, 0)
-        nTop = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuLong), 12 * mfOnePixelSizeX, 0)
+        nLeft = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermShort), 12 * mfOnePixelSizeX, 0)
+        nRight = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermMedium), 12 * mfOnePixelSizeX, 0)
+        nTop = TIIf(goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermLong), 12 * mfOnePixelSizeX, 0)
         ' Without moDP there is no chevron column.
         If moDP Is Nothing Then
             nChevronAreaWidth = 0

@@ -31,7 +31,7 @@ Partial Public Class CChart
                    lTBOLeft - 0.5F, fMin, _
                    lTBORight + 0.5F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaPrice, _
                    lTBOLeft - 0.5F, fMax, _
@@ -43,7 +43,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaFibST, _
                    0F, fMin, 1F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaFibST, _
                    0F, fMax, 1F, fMin, _
@@ -53,7 +53,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaFibMT, _
                    0F, fMin, 1F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaFibMT, _
                    0F, fMax, 1F, fMin, _
@@ -63,7 +63,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaFibLT, _
                    0F, fMin, 1F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaFibLT, _
                    0F, fMax, 1F, fMin, _
@@ -73,7 +73,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaPriceScale, _
                    0F, fMin, 1F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaPriceScale, _
                    0F, fMax, 1F, fMin, _
@@ -83,7 +83,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaStops, _
                    0F, fMin, 1F, fMax, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaStops, _
                    0F, fMax, 1F, fMin, _
@@ -94,7 +94,7 @@ Partial Public Class CChart
                    lTBOLeft - 0.5F, 0F, _
                    lTBORight + 0.5F, fMaxVolume, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaVolume, _
                    lTBOLeft - 0.5F, fMaxVolume, _
@@ -105,7 +105,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaVolumeScale, _
                    0F, 0F, 1F, fMaxVolume, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaVolumeScale, _
                    0F, fMaxVolume, 1F, 0F, _
@@ -116,7 +116,7 @@ Partial Public Class CChart
                    lTBOLeft - 0.5F, 0F, _
                    lTBORight + 0.5F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X ******, Start X
         RenderLine(enuChartArea.enuChartAreaDates, _
                    lTBOLeft - 0.5F, 1F, _
@@ -127,7 +127,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaTitle, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaTitle, _
                    0F, 1F, 1F, 0F, _
@@ -137,7 +137,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaTitlePure, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaTitlePure, _
                    0F, 1F, 1F, 0F, _
@@ -147,7 +147,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaControlsMinimize, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaControlsMinimize, _
                    0F, 1F, 1F, 0F, _
@@ -157,7 +157,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaControlsRestore, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaControlsRestore, _
                    0F, 1F, 1F, 0F, _
@@ -167,7 +167,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaControlsMaximize, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaControlsMaximize, _
                    0F, 1F, 1F, 0F, _
@@ -177,7 +177,7 @@ Partial Public Class CChart
         RenderLine(enuChartArea.enuChartAreaControlsClose, _
                    0F, 0F, 1F, 1F, _
                    lColor0, _
-                   False, enuLineFlags.enuLineFlagDrawBeyondEndpointsYes)
+                   False, enuLineFlags.Line)
         '   End X* ****, Start X
         RenderLine(enuChartArea.enuChartAreaControlsClose, _
                    0F, 1F, 1F, 0F, _
@@ -258,8 +258,8 @@ Partial Public Class CChart
         If fHeight < 0 Then Exit Sub
 
         'Static Lines
-        yC1 = matScales(enuPCDChartZone.enuPCDChartZoneVolume).tDevScale.fOriginY + matScales(enuPCDChartZone.enuPCDChartZoneVolume).tDevScale.fHeight
-        yHeight = matScales(enuPCDChartZone.enuPCDChartZoneVolume).tDevScale.fHeight
+        yC1 = matScales(enuPCDChartZone.enuChartZoneVolumePlot).tDevScale.fOriginY + matScales(enuPCDChartZone.enuChartZoneVolumePlot).tDevScale.fHeight
+        yHeight = matScales(enuPCDChartZone.enuChartZoneVolumePlot).tDevScale.fHeight
         If bLastbar Then
             lEnd = moDP.FindRecordByTBO(lEndTBO)
             lStart = lEnd
@@ -296,7 +296,7 @@ Partial Public Class CChart
 
 
         'Draw price backgrounds
-        DrawBackgroundColors(enuPCDChartZone.enuPCDChartZonePriceBars, lStart, lEnd, alTBO)
+        DrawBackgroundColors(enuPCDChartZone.enuChartZonePricePlot, lStart, lEnd, alTBO)
 
         'Draw caption dividers
         If matScales(enuChartArea.enuChartAreaZMin).tDevScale.fWidth < 65 Or _
@@ -313,7 +313,7 @@ Partial Public Class CChart
         'Draw volume backgrounds
         If mbVolumeVisible And mbShowVolumeData Then
             ' Volume backgrounds need both the volume zone and its data to be shown.
-            DrawBackgroundColors(enuPCDChartZone.enuPCDChartZoneVolume, lStart, lEnd, alTBO)
+            DrawBackgroundColors(enuPCDChartZone.enuChartZoneVolumePlot, lStart, lEnd, alTBO)
             'Draw the Volume lines
             moPicture.Line(enuLineType.Divider, fX, yC1 - 1, _
                            fX + fWidth, yC1 - 1, _
@@ -327,7 +327,7 @@ Partial Public Class CChart
                            mlColorDivider)
         End If
         'Check and draw each plot's background color(s) - Plot coordinate space
-        For x = enuPCDChartZone.enuPCDChartZonePlot1 To enuPCDChartZone.enuPCDChartZonePlot16
+        For x = enuPCDChartZone.enuChartZonePlot1 To enuPCDChartZone.enuChartZonePlot16
             ' Each of Plot1 to Plot16 is checked; hidden plots get neither colours nor a divider.
             If matPlotInfo(x).bVisible Then
                 DrawBackgroundColors(x, lStart, lEnd, alTBO)
@@ -403,11 +403,11 @@ Partial Public Class CChart
             yC0 = matScales(enuChartArea.enuChartAreaFibMT).tDevScale.fOriginX
             moPicture.Line(enuLineType.Divider, yC0, fY + fHeight, yC0, yV0, mlColorDivider)
         'if fibLT is active
-        ElseIf goPatternMgr.FibonacciEnabled(enuTerm.enuTermIntermediate) Then
+        ElseIf goPatternMgr.FibonacciEnabled(enuTerm.enuTermMedium) Then
             yC0 = matScales(enuChartArea.enuChartAreaFibLT).tDevScale.fOriginX
             moPicture.Line(enuLineType.Divider, yC0, fY + fHeight, yC0, yV0, mlColorDivider)
         'if fibBT is active
-        ElseIf goPatternMgr.FibonacciEnabled(enuTerm.enuTermLongTerm) Then
+        ElseIf goPatternMgr.FibonacciEnabled(enuTerm.enuTermLong) Then
             yC0 = matScales(enuChartArea.enuChartAreaFibBT).tDevScale.fOriginX
             moPicture.Line(enuLineType.Divider, yC0, fY + fHeight, yC0, yV0, mlColorDivider)
         End If
@@ -502,11 +502,11 @@ Partial Public Class CChart
         Dim tBar As Single
         Dim mlNumRec As Integer
 
-        nChartZone = enuPCDChartZone.enuPCDChartZonePriceBars
+        nChartZone = enuPCDChartZone.enuChartZonePricePlot
 
         'TTP 2861
-        If goGlobals.Mode = enuMode.enuModeGame OrElse
-                goGlobals.Mode = enuMode.enuModePractice Then
+        If goGlobals.Mode = enuMode.GAME_MODE OrElse
+                goGlobals.Mode = enuMode.SIMULATION_MODE Then
             ' Game and practice modes show bars only up to the current game time, so the record
             ' count is cut to that bar's index plus one. A result of -1 gives 0, and nothing is
             ' drawn.
@@ -547,7 +547,7 @@ Partial Public Class CChart
                         ' both study plots still return values. It ends only once bDone is set and
                         ' either value is missing.
                         Do
-                            If (goGlobals.Mode = enuMode.enuModeGame OrElse goGlobals.Mode = enuMode.enuModePractice) Then
+                            If (goGlobals.Mode = enuMode.GAME_MODE OrElse goGlobals.Mode = enuMode.SIMULATION_MODE) Then
                                 ' In game and practice modes the projection stops Clouds_Length
                                 ' bars after the last shown record. Example: last index 99 and a
                                 ' length of 26 stop once lTop1 exceeds 125.
@@ -768,7 +768,7 @@ Partial Public Class CChart
             Else
                 sTitle = " " & GetTitle()
             End If
-            If goGlobals.Mode = enuMode.enuModeGame Then
+            If goGlobals.Mode = enuMode.GAME_MODE Then
                 ' Game mode replaces the symbol with translated text, overriding both cases above.
                 sTitle = " " & TL("Game Symbol")
             End If
@@ -776,7 +776,7 @@ Partial Public Class CChart
         fFontH = moPicture.TextHeight(sTitle)
         ' The text goes in TitlePure at (0, 1), aligned top-left, and only when the title bar is
         ' shown.
-        If bDraw And mbTitlebarVisible Then RenderText(enuChartArea.enuChartAreaTitlePure, sTitle, 0, 1, mlColorTitle, 0, 0, enuTextFormat.enuRenderTextFormatTop + enuTextFormat.enuRenderTextFormatLeft)
+        If bDraw And mbTitlebarVisible Then RenderText(enuChartArea.enuChartAreaTitlePure, sTitle, 0, 1, mlColorTitle, 0, 0, enuTextFormat.enuTextFormatTop + enuTextFormat.enuTextFormatLeft)
 
         ' Example: a 12-pixel font still yields 14 * mfOnePixelSizeY.
         DrawTitle = TIIf(fFontH >= 14 * mfOnePixelSizeY, fFontH, 14 * mfOnePixelSizeY)
@@ -807,7 +807,7 @@ ExitProc:
             'We will follow the server so in game boards always show the symbol name
             'if the symbol is an index then display the group not the components
             'use moRTData to check symbol type
-            If moRTData.SymbolType = enuSymbolType.enuIndex Then
+            If moRTData.SymbolType = enuSymbolType.enuSymbolTypeIndex Then
                 ' Index symbols are shown through DisplayGroup; all others through DisplaySymbol.
                 sSymbolName = goGlobals.DisplayGroup(If(moRTData Is Nothing, moDP.Symbol, moRTData.Symbol))
             Else

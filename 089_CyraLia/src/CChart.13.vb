@@ -39,9 +39,9 @@ Partial Public Class CChart
         ' Clearing first means every early exit leaves no brackets from an earlier draw.
         moPicture.ClearBuffer(mlFibonacciBuffer)
 
-        If goPatternMgr.FibonacciEnabled(enuTerm.lngTerm_ST) = False And _
-            goPatternMgr.FibonacciEnabled(enuTerm.lngTerm_MT) = False And _
-            goPatternMgr.FibonacciEnabled(enuTerm.lngTerm_LT) = False Then Exit Sub
+        If goPatternMgr.FibonacciEnabled(enuTerm.enuTermShort) = False And _
+            goPatternMgr.FibonacciEnabled(enuTerm.enuTermMedium) = False And _
+            goPatternMgr.FibonacciEnabled(enuTerm.enuTermLong) = False Then Exit Sub
 
         If moDP Is Nothing Then Exit Sub
         If moDP.NumRec <= 0 Then Exit Sub
@@ -84,18 +84,18 @@ Partial Public Class CChart
 
         Dim oOTIndicator As INSCalculations
 
-        For lTerm = enuTerm.lngTerm_ST To enuTerm.lngTerm_LT
+        For lTerm = enuTerm.enuTermShort To enuTerm.enuTermLong
 
             If goPatternMgr.FibonacciEnabled(lTerm) = True Then
 
                 Select Case lTerm
-                    Case enuTerm.lngTerm_ST
+                    Case enuTerm.enuTermShort
                         lChartAreaFibID = enuChartArea.enuChartAreaFibST
                         sChartAreaName = "S"
-                    Case enuTerm.lngTerm_MT
+                    Case enuTerm.enuTermMedium
                         lChartAreaFibID = enuChartArea.enuChartAreaFibMT
                         sChartAreaName = "M"
-                    Case enuTerm.lngTerm_LT
+                    Case enuTerm.enuTermLong
                         lChartAreaFibID = enuChartArea.enuChartAreaFibLT
                         sChartAreaName = "L"
                 End Select
@@ -103,7 +103,7 @@ Partial Public Class CChart
                 ' Each term draws in its own area, one pixel in from that area's left edge.
                 fX = matScales(lChartAreaFibID).tDevScale.fOriginX + 1 * mfOnePixelSizeX
 
-                oOTIndicator = moDP.GetDPCalculation(enuDPCalculationType.lngOTIndicatorType_Fibonacci, lTerm, fHighs)
+                oOTIndicator = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypePivotPoints, lTerm, fHighs)
 
                 Dim lL1 As Integer()
                 Dim lH1 As Integer()
@@ -151,9 +151,9 @@ Partial Public Class CChart
                         If fAlignmentY - (moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX) > fMaxY Then
                             ' The term letter goes past the fFibo23 end if there is room,
                             ' otherwise past the fFibo38 end, otherwise it is left out.
-                            moPicture.Text((sChartAreaName), fX, fAlignmentY - (moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX), 12 * mfOnePixelSizeX, moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX, lColor, moFont, enuTextFormat.lngTextFormat_Center Or enuTextFormat.lngTextFormat_Bottom)
+                            moPicture.Text((sChartAreaName), fX, fAlignmentY - (moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX), 12 * mfOnePixelSizeX, moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX, lColor, moFont, enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatBottom)
                         ElseIf fFibLevel38 + (moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX) < fMinY Then
-                            moPicture.Text((sChartAreaName), fX, fFibLevel38 + 2 * mfOnePixelSizeX, 12 * mfOnePixelSizeX, moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX, lColor, moFont, enuTextFormat.lngTextFormat_Center Or enuTextFormat.lngTextFormat_Bottom)
+                            moPicture.Text((sChartAreaName), fX, fFibLevel38 + 2 * mfOnePixelSizeX, 12 * mfOnePixelSizeX, moPicture.TextHeight(sChartAreaName) + 2 * mfOnePixelSizeX, lColor, moFont, enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatBottom)
                         End If
 
                     End If
@@ -185,7 +185,7 @@ Partial Public Class CChart
         If moDP Is Nothing Then Exit Sub
         If moDP.NumRec <= 0 Then Exit Sub
         ' Earnings are marked only for US stocks.
-        If moDP.SymbolType <> enuSymbolType.sytSTOCK Then Exit Sub
+        If moDP.SymbolType <> enuSymbolType.enuSymbolTypeStock Then Exit Sub
         If moDP.Country <> "US" Then Exit Sub
 
         moPicture.EnableBuffer(mlEarningsBuffer, True, mlBarScale)
@@ -227,7 +227,7 @@ Partial Public Class CChart
                     If fY + fWidth < matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginX + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fWidth Then
                         If fX + fHeight < matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY Then
                             If fX > matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fHeight Then
-                                moPicture.Text((sTemp), lY, lX, fWidth, fHeight, (mlColorText), moFont, enuTextFormat.lngTextFormat_Default)
+                                moPicture.Text((sTemp), lY, lX, fWidth, fHeight, (mlColorText), moFont, enuTextFormat.enuTextFormatLeftTop)
                             End If
                         End If
                     End If
@@ -283,18 +283,18 @@ Partial Public Class CChart
 
         ' The scope is computed on weekly data with compression 1. moDP is reused when it already
         ' is that.
-        If moDP.Periodicity = enuPeriodicity.lngPeriodicity_Weekly And moDP.Compression = 1 Then
+        If moDP.Periodicity = enuPeriodicity.enuPeriodWeekly And moDP.Compression = 1 Then
             objDPWeekly = moDP
         Else
-            objDPWeekly = moDP.GetDP(enuDPConfirmation.lngDPConfirmationType_None, enuPeriodicity.lngPeriodicity_Weekly, 1)
+            objDPWeekly = moDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodWeekly, 1)
         End If
 
         Dim bLiveChart As Boolean
-        bLiveChart = (goGlobals.Mode = enuMode.Live Or goGlobals.Mode = enuMode.Intraday)
+        bLiveChart = (goGlobals.Mode = enuMode.REAL_MODE Or goGlobals.Mode = enuMode.Intraday)
         ' A record of 0 goes to the else branch, so it is handled like no record and the newest
         ' record is used.
         If nRec > 0 Then
-            If moDP.Periodicity = enuPeriodicity.lngPeriodicity_Weekly And moDP.Compression = 1 Then
+            If moDP.Periodicity = enuPeriodicity.enuPeriodWeekly And moDP.Compression = 1 Then
                 lStartRec = nRec
             Else
                 ' Maps the chart record's date to the matching weekly record.
@@ -332,7 +332,7 @@ Partial Public Class CChart
             End If
 
             'Calculate the endrec of the indicator
-            If moDP.Periodicity = enuPeriodicity.lngPeriodicity_Weekly And moDP.Compression = 1 Then
+            If moDP.Periodicity = enuPeriodicity.enuPeriodWeekly And moDP.Compression = 1 Then
                 dEndDate = moDP.TBO(lStartRec) + 1
                 dStartDate = dEndDate
                 lEndRec = objResult.Outlook
@@ -489,7 +489,7 @@ Partial Public Class CChart
                                     ' position lies within its own band.
                                     If dTPC < dTemp2 Then
                                         If dTPC + dFontHeight > dTemp1 Then
-                                            moPicture.Text((sResult), (lTop), dTPC, dFontWidth, dFontHeight, (mlColorText), moFont, enuTextFormat.lngTextFormat_Default)
+                                            moPicture.Text((sResult), (lTop), dTPC, dFontWidth, dFontHeight, (mlColorText), moFont, enuTextFormat.enuTextFormatLeftTop)
                                         End If
                                     End If
                                 End If
@@ -520,7 +520,7 @@ Partial Public Class CChart
             If dTemp3 + dFontWidth < matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginX + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fWidth Then
                 If dTemp4 + dFontHeight < matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY Then
                     If dTemp4 > matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fHeight Then
-                        moPicture.Text((sResult), (lTop), dTPC, dFontWidth, dFontHeight, (mlColorText), moFont, enuTextFormat.lngTextFormat_Default)
+                        moPicture.Text((sResult), (lTop), dTPC, dFontWidth, dFontHeight, (mlColorText), moFont, enuTextFormat.enuTextFormatLeftTop)
                     End If
                 End If
             End If
@@ -587,7 +587,7 @@ Partial Public Class CChart
 
         fFontHeight = moPicture.TextHeight("0123456789.,")
 
-        nFormat = enuTextFormat.lngTextFormat_Right Or enuTextFormat.lngTextFormat_VCenter Or TIIf(mbScaleAtLeft = True, enuTextFormat.lngTextFormat_Left, enuTextFormat.lngTextFormat_Right)
+        nFormat = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatVCenter Or TIIf(mbScaleAtLeft = True, enuTextFormat.enuTextFormatLeft, enuTextFormat.enuTextFormatRight)
 
         ' On any of these exits the function returns 0 and mfMaxPriceScaleWidth is left as it was.
         If (matScales(enuChartArea.enuChartAreaPriceScale).tDevScale.fWidth < mfSMALLESTWIDTH) Or (matScales(enuChartArea.enuChartAreaPriceScale).tDevScale.fHeight < 75) Or (fFontHeight = 0) Or (fMax <= fMin) Then Exit Function

@@ -325,7 +325,7 @@ Public Partial Class CChart
 
         GetPCForDateScale(nMaxLabels, bTopLine, lStartTBO, lEndTBO, moDP, tPeriodicity, nCompression)
 
-        If tPeriodicity >= enuPeriodicity.enuPeriodicityMonth Then
+        If tPeriodicity >= enuPeriodicity.enuPeriodMonthly Then
             oTradePeriod = goTradePeriodMgr.GetReference(moDP.Symbol, moDP.Country, moDP.TradePeriodPC.Exchange, tPeriodicity, nCompression, moDP.TradePeriodPC.TimeZone, Nothing)
         Else
             oTradePeriod = goTradePeriodMgr.GetReference(moDP.Symbol, moDP.Country, moDP.TradePeriodPC.Exchange, tPeriodicity, nCompression)
@@ -335,7 +335,7 @@ Public Partial Class CChart
         ' back one period at a time.
         dLabel = oTradePeriod.MakeTradeDate(dPosAndEnd)
 
-        fRight = IOTPicture_XUserToDev(lEndTBO, enuChartArea.enuChartAreaDates)
+        fRight = ZenveLor_IOTPicture_XUserToDev(lEndTBO, enuChartArea.enuChartAreaDates)
         dLastBarDate = dPosAndEnd
 
         Do While dLabel >= dStart And Not bLast
@@ -354,14 +354,14 @@ Public Partial Class CChart
 
             ' Intraday, daily and weekly labels are centred on their tick. For other periodicities
             ' fMulti stays 0, so the text starts at the tick.
-            If CPeriod.IsIntradayPeriodicity(tPeriodicity) OrElse tPeriodicity = enuPeriodicity.enuPeriodicityDaily Or tPeriodicity = enuPeriodicity.enuPeriodicityWeek Then
+            If CPeriod.IsIntradayPeriodicity(tPeriodicity) OrElse tPeriodicity = enuPeriodicity.enuPeriodDaily Or tPeriodicity = enuPeriodicity.enuPeriodWeekly Then
                 fMulti = fPosAndLen / 2
             End If
 
             ' grab DP index of this label
             lOffset = moDP.TradePeriodPC.ConvertDateToTBO(dLabel)
 
-            fRight = IOTPicture_XUserToDev(lOffset, enuChartArea.enuChartAreaDates)
+            fRight = ZenveLor_IOTPicture_XUserToDev(lOffset, enuChartArea.enuChartAreaDates)
 
             If Not Clip(enuChartArea.enuChartAreaDates, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), fPosAndLen, fItemLen, -fMulti, 0) Then
 
@@ -370,7 +370,7 @@ Public Partial Class CChart
                 ' right end, so overlapping labels are skipped. 0 marks that no label has been
                 ' drawn yet.
                 If (fRight + fMulti < fLastRight) OrElse fLastRight = 0 Then
-                    RenderText(enuChartArea.enuChartAreaDates, sText, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), mlColorText, -fMulti, 0, enuTextFormat.enuNoClip)
+                    RenderText(enuChartArea.enuChartAreaDates, sText, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), mlColorText, -fMulti, 0, enuTextFormat.enuTextFormatNoClip)
                     fLastRight = fRight - fMulti
                 End If
 
@@ -411,16 +411,16 @@ Public Partial Class CChart
                 fTextPos = moPicture.TextWidth(sText)
                 fItemLen = moPicture.TextHeight(sText)
 
-                If tPeriodicity = enuPeriodicity.enuPeriodicityIntraday Or tPeriodicity = enuPeriodicity.enuPeriodicityDaily Or tPeriodicity = enuPeriodicity.enuPeriodicityWeek Then
+                If tPeriodicity = enuPeriodicity.enuPeriodMinutes Or tPeriodicity = enuPeriodicity.enuPeriodDaily Or tPeriodicity = enuPeriodicity.enuPeriodWeekly Then
                     fMulti = fTextPos / 2
                 End If
 
                 lOffset = moDP.TradePeriodPC.ConvertDateToTBO(dLabel)
                 If Not Clip(enuChartArea.enuChartAreaDates, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), fTextPos, fItemLen, -fMulti, 0) Then
-                    fPosAndLen = IOTPicture_XUserToDev(lOffset, enuChartArea.enuChartAreaDates)
+                    fPosAndLen = ZenveLor_IOTPicture_XUserToDev(lOffset, enuChartArea.enuChartAreaDates)
                     ' We reached the first label - stop here
                     If fPosAndLen + fTextPos < fRight Then
-                        RenderText(enuChartArea.enuChartAreaDates, sText, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), mlColorText, -fMulti, 0, enuTextFormat.enuNoClip)
+                        RenderText(enuChartArea.enuChartAreaDates, sText, lOffset, 0.5 + TIIf(bTopLine, 0.5, 0), mlColorText, -fMulti, 0, enuTextFormat.enuTextFormatNoClip)
                     End If
                     Exit Do
                 End If
@@ -454,8 +454,8 @@ Public Partial Class CChart
             ' from the first DP bar we derive its TBO and by converting
             ' the rest of the DP bars this way we're finding their TBO
             If VelnoMex.CPeriod.IsCalculated(mnPeriodicity) Then
-                If oDP.Period.BasePeriodicity = enuPeriodicity.enuPeriodicityNonTimeBased Then
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                If oDP.Period.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 1
                 Else
                     nPeriodicity = oDP.Period.BasePeriodicity
@@ -476,7 +476,7 @@ Public Partial Class CChart
             Else
                 ' Non-calculated non-time-based data skips spacing entirely: daily on the top
                 ' line, 1-minute intraday on the bottom.
-                nPeriodicity = IIf(bTopLine, enuPeriodicity.enuPeriodicityDaily, enuPeriodicity.enuPeriodicityIntraday)
+                nPeriodicity = IIf(bTopLine, enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodMinutes)
                 nCompression = 1
                 Exit Sub
             End If
@@ -499,19 +499,19 @@ Public Partial Class CChart
             ' top line can display days, weeks, months, years..
             Select Case True
                 Case fMillisecond < 1 / 24
-                    nPeriodicity = enuPeriodicity.enuPeriodicityDaily
+                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                     nCompression = 1
 
                 Case fMillisecond < 1
-                    nPeriodicity = enuPeriodicity.enuPeriodicityWeek
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
                     nCompression = 1
 
                 Case fMillisecond < 5
-                    nPeriodicity = enuPeriodicity.enuPeriodicityMonth
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
                     nCompression = 1
 
                 Case Else
-                    nPeriodicity = enuPeriodicity.enuPeriodicityYear
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
                     ' For example, 800 days per label gives 1 + Fix(2.29) = 3 years per label.
                     nCompression = CShort(1 + Fix(fMillisecond / 350))
             End Select
@@ -521,55 +521,55 @@ Public Partial Class CChart
             Select Case True
                 ' there is space for at least one minute item
                 Case fMillisecond < 1 / 1440
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 1
 
                     ' there is space for at least one five minute item
                 Case fMillisecond < 5 / 1440
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 5
 
                     ' there is space for at least one fifteen minute item
                 Case fMillisecond < 15 / 1440
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 15
 
                     ' there is space for at least one thirty minute item
                 Case fMillisecond < 30 / 1440
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 30
 
                     ' label every 60 minutes - hours
                 Case fMillisecond < 60 / 1440
-                    nPeriodicity = enuPeriodicity.enuPeriodicityIntraday
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     nCompression = 60
 
                     ' there is space for at least one daily item
                 Case fMillisecond < 1
-                    nPeriodicity = enuPeriodicity.enuPeriodicityDaily
+                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                     nCompression = 1
 
                     ' there is space for at least one weekly item
                 Case fMillisecond < 5
-                    nPeriodicity = enuPeriodicity.enuPeriodicityWeek
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
                     nCompression = 1
 
                     ' there is space for at least one monthly item
                 Case fMillisecond < 31
-                    nPeriodicity = enuPeriodicity.enuPeriodicityMonth
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
                     nCompression = 1
 
                     ' there is space for at least one quarterly item
                 Case fMillisecond < mfSMALLESTHEIGHT
-                    nPeriodicity = enuPeriodicity.enuPeriodicityQuarter
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     nCompression = 1
 
                 Case fMillisecond < 400
-                    nPeriodicity = enuPeriodicity.enuPeriodicityQuarter
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     nCompression = 2
 
                 Case Else
-                    nPeriodicity = enuPeriodicity.enuPeriodicityYear
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
                     nCompression = CShort(1 + Fix(fMillisecond / 350))
             End Select
 
@@ -586,21 +586,21 @@ Public Partial Class CChart
 
     Private Function FormatDateLabel(ByVal dLabel As Date, ByVal nPeriodicity As enuPeriodicity, ByVal bTopLine As Boolean) As String
         Select Case nPeriodicity
-            Case enuPeriodicity.enuPeriodicityIntraday
+            Case enuPeriodicity.enuPeriodMinutes
                 FormatDateLabel = Format(dLabel, "HH:mm")
 
-            Case enuPeriodicity.enuPeriodicityDaily
+            Case enuPeriodicity.enuPeriodDaily
                 ' "%d" forces the custom day-of-month format. A bare "d" would be the standard
                 ' short-date pattern.
                 FormatDateLabel = Format(dLabel, TIIf(bTopLine, "MMM dd", "%d"))
 
-            Case enuPeriodicity.enuPeriodicityWeek
+            Case enuPeriodicity.enuPeriodWeekly
                 FormatDateLabel = Format(dLabel, TIIf(bTopLine, "MMM dd", "%d"))
 
-            Case enuPeriodicity.enuPeriodicityMonth
+            Case enuPeriodicity.enuPeriodMonthly
                 FormatDateLabel = Format(dLabel, "MMM")
 
-            Case enuPeriodicity.enuPeriodicityQuarter
+            Case enuPeriodicity.enuPeriodQuarterly
                 ' For example, January gives CInt(0.67) = 1, March CInt(1.33) = 1 and April
                 ' CInt(1.67) = 2. (m + 1) / 3 never ends in .5, so rounding ties cannot occur.
                 FormatDateLabel = "Q" & CInt((dLabel.Month + 1) / 3).ToString()
@@ -642,7 +642,7 @@ Public Partial Class CChart
         If goGlobals.Mode <> enuMode.enuModeMutualFundManager Then sText = sText & " "
 
         If bDraw Then
-            nFormat = enuTextFormat.enuNoClip Or TIIf(mbScaleAtLeft, enuAlignRight, enuAlignLeft)
+            nFormat = enuTextFormat.enuTextFormatNoClip Or TIIf(mbScaleAtLeft, enuAlignRight, enuAlignLeft)
             ' The label sits at fMaxVolume * mfVOLUMESLACK, the same height where the history
             ' marker on the volume scale ends.
             RenderText(enuChartArea.enuChartAreaVolumeScale, sText, 0, fMaxVolume * mfVOLUMESLACK, mlColorText, 0, 0, nFormat)
@@ -764,7 +764,7 @@ Public Partial Class CChart
 
             ' A button is drawn only when its area starts right of the Plot5 area's right edge.
             If matScales(nChartArea).tDevScale.fOriginX > fScalesRight Then
-                RenderText(nChartArea, sText, X1, Y1, mlColorRTStatsText, 0, 1, enuTextFormat.enuNoClip)
+                RenderText(nChartArea, sText, X1, Y1, mlColorRTStatsText, 0, 1, enuTextFormat.enuTextFormatNoClip)
                 DrawButton(mbLockTimeFrame, matScales(nChartArea).tDevScale.fOriginX, matScales(nChartArea).tDevScale.fOriginY - 2, matScales(nChartArea).tDevScale.fWidth, matScales(nChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, True)
             End If
         End If
@@ -779,7 +779,7 @@ Public Partial Class CChart
             sText = "  " & LockSymbolText(bShortButtons)
 
             If matScales(nChartArea).tDevScale.fOriginX > fScalesRight Then
-                RenderText(nChartArea, sText, X1, Y1, mlColorRTStatsText, 0, 1, enuTextFormat.enuNoClip)
+                RenderText(nChartArea, sText, X1, Y1, mlColorRTStatsText, 0, 1, enuTextFormat.enuTextFormatNoClip)
                 DrawButton(mbLockSymbol, matScales(nChartArea).tDevScale.fOriginX, matScales(nChartArea).tDevScale.fOriginY - 2, matScales(nChartArea).tDevScale.fWidth, matScales(nChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, True)
             End If
         End If
@@ -789,7 +789,7 @@ Public Partial Class CChart
         If mbLockAutoScaleVisible And (matScales(nChartArea).tDevScale.fOriginX > fScalesRight) Then
             X1 = matScales(nChartArea).tUserScale.fOriginX
             Y1 = matScales(nChartArea).tUserScale.fOriginY + matScales(nChartArea).tUserScale.fHeight
-            RenderText(nChartArea, TIIf(bShortButtons, TL(" S "), TL(" Scale ")), X1, Y1, mlColorRTStatsText, 1, 1, enuTextFormat.enuNoClip)
+            RenderText(nChartArea, TIIf(bShortButtons, TL(" S "), TL(" Scale ")), X1, Y1, mlColorRTStatsText, 1, 1, enuTextFormat.enuTextFormatNoClip)
             X1 = matScales(nChartArea).tDevScale.fOriginX + matScales(nChartArea).tDevScale.fWidth - 16
             Y1 = matScales(nChartArea).tDevScale.fOriginY + matScales(nChartArea).tDevScale.fHeight
             ' The auto-scale button shows as pressed when auto-scaling is not locked.
@@ -801,12 +801,12 @@ Public Partial Class CChart
         If mbLockGroupVisible And (matScales(nChartArea).tDevScale.fOriginX > fScalesRight) Then
             X1 = matScales(nChartArea).tUserScale.fOriginX
             Y1 = matScales(nChartArea).tUserScale.fOriginY + matScales(nChartArea).tUserScale.fHeight
-            RenderText(nChartArea, TIIf(bShortButtons, TL(" G "), TL(" Group ")), X1, Y1, mlColorRTStatsText, 10, 1, enuTextFormat.enuNoClip)
+            RenderText(nChartArea, TIIf(bShortButtons, TL(" G "), TL(" Group ")), X1, Y1, mlColorRTStatsText, 10, 1, enuTextFormat.enuTextFormatNoClip)
             X1 = matScales(nChartArea).tDevScale.fOriginX + matScales(nChartArea).tDevScale.fWidth - 16
             Y1 = matScales(nChartArea).tDevScale.fOriginY + matScales(nChartArea).tDevScale.fHeight
             ' The group button is pressed only for a specified-group lock, and it is drawn inset
             ' by 5 and narrowed by 6.
-            DrawButton(mnLockType = enuLockType.enuLockSpecifiedGroup, matScales(nChartArea).tDevScale.fOriginX + 5, matScales(nChartArea).tDevScale.fOriginY - 2, matScales(nChartArea).tDevScale.fWidth - 6, matScales(nChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, False)
+            DrawButton(mnLockType = enuLockType.enuLockSymbolGroup, matScales(nChartArea).tDevScale.fOriginX + 5, matScales(nChartArea).tDevScale.fOriginY - 2, matScales(nChartArea).tDevScale.fWidth - 6, matScales(nChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, False)
         End If
     End Sub
 

@@ -166,34 +166,34 @@ Partial Public Class CChart
         'DRAW: Outline the button with appropriate colors
         If moPicture.API = False Then
             If bDown Then
-                moPicture.Line(enuLineStyle.LINE_SHADED, fX, fY, fX + fWidth, fY + fHeight, &HFFC0C0C0)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY + fHeight, fX + fWidth, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFE0E0E0)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX + fWidth, fY, &HFFE0E0E0)
+                moPicture.Line(enuLineStyle.enuLineStyleDot, fX, fY, fX + fWidth, fY + fHeight, &HFFC0C0C0)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY + fHeight, fX + fWidth, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFE0E0E0)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX + fWidth, fY, &HFFE0E0E0)
             Else
-                moPicture.Line(enuLineStyle.LINE_SHADED, fX, fY, fX + fWidth, fY + fHeight, &HFF808080)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFC0C0C0)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX, fY + fHeight, &HFFC0C0C0)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + fWidth, fY, fX + fWidth, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX + fWidth, fY, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleDot, fX, fY, fX + fWidth, fY + fHeight, &HFF808080)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFC0C0C0)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX, fY + fHeight, &HFFC0C0C0)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + fWidth, fY, fX + fWidth, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX + fWidth, fY, mlEXITCOLOR)
             End If
         Else
             ' The pressed state with API adds two extra lines, each offset by one unit.
             If bDown Then
-                moPicture.Line(enuLineStyle.LINE_SHADED, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY + fHeight, fX + fWidth, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFFFFFFF)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX + fWidth, fY, &HFFFFFFFF)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + 1, fY + fHeight + 1, fX + fWidth, fY + fHeight + 1, &HFFA0A0A0)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + 1, fY - 1, fX + 1, fY + fHeight + 1, &HFFA0A0A0)
+                moPicture.Line(enuLineStyle.enuLineStyleDot, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY + fHeight, fX + fWidth, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFFFFFFF)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX + fWidth, fY, &HFFFFFFFF)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + 1, fY + fHeight + 1, fX + fWidth, fY + fHeight + 1, &HFFA0A0A0)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + 1, fY - 1, fX + 1, fY + fHeight + 1, &HFFA0A0A0)
             Else
-                moPicture.Line(enuLineStyle.LINE_SHADED, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFFFFFFF)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX, fY + fHeight, &HFFFFFFFF)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX + fWidth, fY, fX + fWidth, fY + fHeight, mlEXITCOLOR)
-                moPicture.Line(enuLineStyle.LINE_SOLID, fX, fY, fX + fWidth, fY, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleDot, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFFFFFFF)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX, fY + fHeight, &HFFFFFFFF)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX + fWidth, fY, fX + fWidth, fY + fHeight, mlEXITCOLOR)
+                moPicture.Line(enuLineStyle.enuLineStyleSolid, fX, fY, fX + fWidth, fY, mlEXITCOLOR)
             End If
         End If
 
@@ -300,17 +300,17 @@ Partial Public Class CChart
         ByVal fRightBottomX As Single, ByVal fRightBottomY As Single)
 
         'Shading for the data window
-        moPicture.Line(enuLineStyle.LINE_SHADED, fLeftTopX, fLeftTopY, fRightBottomX, fRightBottomY, mlColorDataValuesBackground)
-        moPicture.Line(enuLineStyle.LINE_SOLID, fRightBottomX, fLeftTopY, fRightBottomX, fRightBottomY + 1, mlEXITCOLOR)
+        moPicture.Line(enuLineStyle.enuLineStyleDot, fLeftTopX, fLeftTopY, fRightBottomX, fRightBottomY, mlColorDataValuesBackground)
+        moPicture.Line(enuLineStyle.enuLineStyleSolid, fRightBottomX, fLeftTopY, fRightBottomX, fRightBottomY + 1, mlEXITCOLOR)
 
         'Bottom line of the data window
-        moPicture.Line(enuLineStyle.LINE_SOLID, fLeftTopX, fRightBottomY, fRightBottomX, fRightBottomY, mlEXITCOLOR)
+        moPicture.Line(enuLineStyle.enuLineStyleSolid, fLeftTopX, fRightBottomY, fRightBottomX, fRightBottomY, mlEXITCOLOR)
 
         'Left line of the data window
-        moPicture.Line(enuLineStyle.LINE_SOLID, fLeftTopX, fLeftTopY, fLeftTopX, fRightBottomY + 1, mlEXITCOLOR)
+        moPicture.Line(enuLineStyle.enuLineStyleSolid, fLeftTopX, fLeftTopY, fLeftTopX, fRightBottomY + 1, mlEXITCOLOR)
 
         'Top line of the data window
-        moPicture.Line(enuLineStyle.LINE_SOLID, fLeftTopX, fLeftTopY - 1, fRightBottomX, fLeftTopY - 1, mlEXITCOLOR)
+        moPicture.Line(enuLineStyle.enuLineStyleSolid, fLeftTopX, fLeftTopY - 1, fRightBottomX, fLeftTopY - 1, mlEXITCOLOR)
 
     End Sub
 

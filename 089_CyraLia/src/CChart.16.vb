@@ -233,7 +233,7 @@ Partial Public Class CChart
             End If
 
             ' Copy-pen mode is restored for later drawing.
-            moPicture.DrawMode = enuPCDDrawMode.PCDrawModeCopyPen
+            moPicture.DrawMode = enuPCDDrawMode.enuDrawCopyPen
 
             ' The previous position is only tracked on the API path; the non-API path leaves it
             ' unchanged.
@@ -296,7 +296,7 @@ AllDone:
         If matScales(0).tUserScale.fHeight = 0 Then Exit Sub
         If lNumRec <= 0 Then Exit Sub
 
-        If mnChartType = enuChartType.enuChartTypeMixed AndAlso CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.PointF Then
+        If mnChartType = enuChartType.enuChartTypeAuto AndAlso CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodPointAndFigure Then
             lBufferIndex = mlBarScale
         Else
             lBufferIndex = mlBarScale
@@ -327,25 +327,25 @@ AllDone:
         Select Case mnChartType
             Case enuChartType.enuChartTypeBar
                 ' Point-and-figure periodicity overrides the chart type in every case.
-                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.PointF Then
+                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodPointAndFigure Then
                     DrawBars_PointAndFigure(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, anNumArcs, alTBO, afOpen, afHigh, afLow, afClose, afOpenInt, adDate, oDPMulti)
                 Else
                     DrawBars_Bar(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, alTBO, afOpen, afHigh, afLow, afClose, oDPMulti)
                 End If
             Case enuChartType.enuChartTypeCandle
-                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.PointF Then
+                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodPointAndFigure Then
                     DrawBars_PointAndFigure(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, anNumArcs, alTBO, afOpen, afHigh, afLow, afClose, afOpenInt, adDate, oDPMulti)
                 Else
                     DrawBars_Candle(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, alTBO, afOpen, afHigh, afLow, afClose, adDate, oDPMulti)
                 End If
             Case enuChartType.enuChartTypeLine
-                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.PointF Then
+                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodPointAndFigure Then
                     DrawBars_PointAndFigure(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, anNumArcs, alTBO, afOpen, afHigh, afLow, afClose, afOpenInt, adDate, oDPMulti)
                 Else
                     DrawBars_Line(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, alTBO, afOpen, afHigh, afLow, afClose, oDPMulti)
                 End If
-            Case enuChartType.enuChartTypeMixed
-                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.PointF Then
+            Case enuChartType.enuChartTypeAuto
+                If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodPointAndFigure Then
                     DrawBars_PointAndFigure(lStartRec, lEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, anNumArcs, alTBO, afOpen, afHigh, afLow, afClose, afOpenInt, adDate, oDPMulti)
                 Else
                     ' Mixed charts draw lines for data without OHLC and candles otherwise.
@@ -470,7 +470,7 @@ AllDone:
         ' clamped only when the price scale is adjusted.
         fPreClose = VelnoMex.modUtility.TIIf(fPreClose > fMax, fMax, VelnoMex.modUtility.TIIf(fPreClose < fMin, fMin, fPreClose))
 
-        bColorFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePrice, "Bar Edge", lStartRec, lEndRec, alColorArray)
+        bColorFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar Edge", lStartRec, lEndRec, alColorArray)
 
         For lIndex = lStartRec To lEndRec
 
@@ -532,8 +532,8 @@ AllDone:
         fMin = matScales(1).tUserScale.fOriginY
         fMax = fMin + matScales(1).tUserScale.fHeight
 
-        bColorFillFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePrice, "Bar", lStartRec, lEndRec, alColorArrayFill)
-        bColorOutlineFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePrice, "Bar Edge", lStartRec, lEndRec, alColorArrayOutline)
+        bColorFillFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar", lStartRec, lEndRec, alColorArrayFill)
+        bColorOutlineFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar Edge", lStartRec, lEndRec, alColorArrayOutline)
 
         If oDPMulti IsNot Nothing Then
             ' Coarse mode applies when the overlay has a higher periodicity, or the same
@@ -712,7 +712,7 @@ AllDone:
             fBarWidth = fPixelBarWidth
         End If
 
-        bColorFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePrice, "Bar Edge", lStartRec, lEndRec, alColorArray)
+        bColorFound = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar Edge", lStartRec, lEndRec, alColorArray)
 
         For lIndex = lStartRec To lEndRec
 

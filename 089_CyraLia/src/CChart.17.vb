@@ -98,9 +98,9 @@ Partial Public Class CChart
 		Dim fHighY As Single = fBoxSize + matScales(enuChartArea.enuChartAreaPrice).tUserScale.fHeight
 
 		'check for any special bar coloring
-		Dim lRet1 As Boolean = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuPCDCharZonePrice, "Bar", lStartRec, lEndRec, lBarColor)
+		Dim lRet1 As Boolean = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar", lStartRec, lEndRec, lBarColor)
 		'check for any special bar outline coloring
-		Dim lRet2 As Boolean = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuPCDCharZonePrice, "Bar Edge", lStartRec, lEndRec, lLineColor)
+		Dim lRet2 As Boolean = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZonePricePlot, "Bar Edge", lStartRec, lEndRec, lLineColor)
 		If Not oDPMulti Is Nothing Then
 			' True only when oDPMulti has a greater periodicity than the chart, or the same
 			' periodicity with a greater compression. Those bars are drawn wide behind the chart's
@@ -316,9 +316,9 @@ Partial Public Class CChart
 		eDrawMode = DrawMode
 		' Drawing state is switched for the boxes; only LineWidth and DrawMode are saved and put
 		' back at the end.
-		DrawMode = enuPCDDrawMode.enuPCDDrawMode_CopyMerge
+		DrawMode = enuPCDDrawMode.enuDrawMergePen
 		DrawScale = 1
-		LineStyle = enuLineStyle.enuPCDLineStyleSolid
+		LineStyle = enuLineStyle.enuLineStyleSolid
 		LineWidth = 2
 
 		CalculatePixelInUserScale(enuChartArea.enuChartAreaPrice, fHIGH_PX, fLOW_PX)
@@ -419,7 +419,7 @@ Partial Public Class CChart
 		End If
 
 		'check for any special bar coloring
-		bRet = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuPCDCharZoneVolume, "Volume", lBarFirst, lEndBar, lColor)
+		bRet = moTemplate.GetColorArray(moDP, enuPCDChartZone.enuChartZoneVolumePlot, "Volume", lBarFirst, lEndBar, lColor)
 
 		' Draw each volume bar.
 		For lBar = lBarFirst To lEndBar
@@ -594,7 +594,7 @@ Partial Public Class CChart
 
 			'get a reference to the data period
 			lLine = 10
-			rDP = moDP.GetDP(enuDPConfirmation.enuDPAll, nPeriodicity, nCompression)
+			rDP = moDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, nPeriodicity, nCompression)
 			If rDP Is Nothing Then
 				Exit Function
 			End If

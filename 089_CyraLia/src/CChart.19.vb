@@ -64,7 +64,7 @@ Partial Public Class CChart
 			' against itself, because equal compressions leave remainder 0, so that slot is
 			' filled.
 			If (oPeriod.Periodicity = CType(oMainDP, CNSDPBase).Periodicity) And (oPeriod.Compression = CType(oMainDP, CNSDPBase).Compression) Then nBaseDPIndex = nPos
-			oDP = CType(oMainDP, CNSDPBase).GetDP(enuDPConfirmation.Complete, oPeriod.Periodicity, oPeriod.Compression)
+			oDP = CType(oMainDP, CNSDPBase).GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oPeriod.Periodicity, oPeriod.Compression)
 			' The filter depends on the direction of the request, so the same list can differ for
 			' positive and negative offsets.
 			If (ValidateMultiTimeframe(oMainDP, oDP, (nMultiTimeframe > 0)) Or Not bValidDPsOnly) Then
@@ -89,7 +89,7 @@ Partial Public Class CChart
 		' Find the list index in the valid periodicity array.
 		nTargetIndex = nBaseDPIndex + nMultiTimeframe
 		oPeriod = satPeriodicities(nTargetIndex)
-		oDP = CType(oMainDP, CNSDPBase).GetDP(enuDPConfirmation.Complete, oPeriod.Periodicity, oPeriod.Compression)
+		oDP = CType(oMainDP, CNSDPBase).GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, oPeriod.Periodicity, oPeriod.Compression)
 		Return oDP
 	End Function
 
@@ -117,31 +117,31 @@ Partial Public Class CChart
 			If (VelnoMex.CPeriod.IsNonTimeBased(CType(oLowerDP, CNSDPBase).Periodicity)) Then Return False
 			' Returns false if the lower timeframe does not divide evenly into the higher timeframe.
 			Select Case CType(oHigherDP, CNSDPBase).Periodicity
-				Case enuPeriodicity.cpnIntradaySession
-				Case enuPeriodicity.cpnIntraday
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntradaySession) Then
+				Case enuPeriodicity.enuPeriodHours
+				Case enuPeriodicity.enuPeriodMinutes
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodHours) Then
 						' An intraday higher timeframe over a session-based lower one needs the
 						' session count to divide by the lower compression. With 6 sessions, a
 						' compression of 2 or 3 passes and 4 fails.
 						If (oHigherDP.TradePeriodPC.NumSessions Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
 					End If
-				Case enuPeriodicity.cpnDaily
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntraday) Then Return False
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntradaySession) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
-				Case enuPeriodicity.cpnWeekly
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnDaily) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntraday) Then Return False
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntradaySession) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
-				Case enuPeriodicity.cpnMonthly
-					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnWeekly) Then
+				Case enuPeriodicity.enuPeriodDaily
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodMinutes) Then Return False
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodHours) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
+				Case enuPeriodicity.enuPeriodWeekly
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodDaily) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodMinutes) Then Return False
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodHours) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
+				Case enuPeriodicity.enuPeriodMonthly
+					If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodWeekly) Then
 						' Weekly bars fit a month only through 4 Mod compression. Compressions 1,
 						' 2 and 4 pass; 3 fails.
 						If (4 Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
-					ElseIf (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnDaily) Then
+					ElseIf (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodDaily) Then
 						If (mnFIBAREAWIDTHPX Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
 					Else
-						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntraday) Then Return False
-						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.cpnIntradaySession) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
+						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodMinutes) Then Return False
+						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodHours) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False
 					End If
 			End Select
 		End If
@@ -232,7 +232,7 @@ Partial Public Class CChart
 			' or it might be one or a dozen bars when called by an OnData event. Let
 			' the picture decide how to handle this.
 
-			If (mnChartType = enuChartType.enuChartTypeLine) And (CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.cpnTickBased) Then
+			If (mnChartType = enuChartType.enuChartTypeLine) And (CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodTicks) Then
 				moPicture.EnableBuffer(mlBarBuffer, True, mlBarScale)
 			Else
 				moPicture.EnableBuffer(mlBarBuffer, True, mlBarScale)
@@ -349,7 +349,7 @@ Partial Public Class CChart
 		tFont.Bold = True
 
 		moPicture.Ellipse(fX, fY, fX + fWidth, fY + fHeight, -10067, -10067, 0, 0, 0)
-		moPicture.Text(sI, fX + 2, fY - 1, 8, fHeight, -1, tFont, enuTextFormat.DT_CENTER Or enuTextFormat.DT_VCENTER)
+		moPicture.Text(sI, fX + 2, fY - 1, 8, fHeight, -1, tFont, enuTextFormat.enuTextFormatHCenter Or enuTextFormat.enuTextFormatVCenter)
 
 	End Sub
 
@@ -423,7 +423,7 @@ Partial Public Class CChart
 				DrawFullPaneCaption(enuChartArea.enuChartAreaVolume)
 				' Each indicator zone is cast directly to enuChartArea, so the two enumerations
 				' must keep matching values.
-				For eArea = enuPCDChartZone.enuChartIndicatorZone1 To enuPCDChartZone.enuChartIndicatorZone16
+				For eArea = enuPCDChartZone.enuChartZonePlot1 To enuPCDChartZone.enuChartZonePlot16
 					If matPlotInfo(eArea).bVisible Then
 						DrawFullPaneCaption(CType(eArea, enuChartArea))
 					End If
@@ -431,9 +431,9 @@ Partial Public Class CChart
 
 				nStep = 5
 				If (mbDebug) Or (gbDebug) Then
-					moPicture.Text("Number of allocated scales: " & mlNumScales - 66, 300, 100, 0, 0, mlColorText, moFont, enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX)
-					moPicture.Text("Number of graphs: " & mcolGraphs.Count, 300, 120, 0, 0, mlColorText, moFont, enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX)
-					moPicture.Text("PlotTime: " & Format((Now - dtDebugStartTime).TotalMilliseconds / 1000, "0.00") & " sec", 300, 140, 0, 0, mlColorText, moFont, enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX)
+					moPicture.Text("Number of allocated scales: " & mlNumScales - 66, 300, 100, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix)
+					moPicture.Text("Number of graphs: " & mcolGraphs.Count, 300, 120, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix)
+					moPicture.Text("PlotTime: " & Format((Now - dtDebugStartTime).TotalMilliseconds / 1000, "0.00") & " sec", 300, 140, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix)
 				End If
 				mbDirtyGraphs = False
 			End If
@@ -538,7 +538,7 @@ Partial Public Class CChart
 							' No visible plots are available so use the default caption text color.
 							lnColor = mlColorText
 						End If
-						moPicture.Text(sCaption, lnPos, tVisScale.fOriginY, 0, 0, lnColor, moFont, enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX)
+						moPicture.Text(sCaption, lnPos, tVisScale.fOriginY, 0, 0, lnColor, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix)
 					End If
 
 					' Captions are spaced 15 screen pixels apart.
@@ -556,7 +556,7 @@ Partial Public Class CChart
 			If lnPos + lnWidth >= tVisScale.fOriginX + tVisScale.fWidth Then
 				' The caption must not be drawn, it exceeds the available width in the chart.
 			Else
-				moPicture.Text(matPlotInfo(nArea).sCaption, lnPos, tVisScale.fOriginY, 0, 0, mlColorText, moFont, enuTextFormat.DT_LEFT Or enuTextFormat.DT_NOPREFIX)
+				moPicture.Text(matPlotInfo(nArea).sCaption, lnPos, tVisScale.fOriginY, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatLeft Or enuTextFormat.enuTextFormatNoPrefix)
 			End If
 		End If
 

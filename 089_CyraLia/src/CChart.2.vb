@@ -174,9 +174,9 @@ Partial Public Class CChart
     Private Sub RecalcChart(ByVal nRecalc As ZenveLor.enuRecalcChart, ByRef oPlot As ZenveLor.IOTSystemPlotEx) Implements ZenveLor.IOTPicture.RecalcChart
         If moPicture Is Nothing Then Exit Sub
 
-        If nRecalc = ZenveLor.enuRecalcChart.enuRecalcTemplate Then
+        If nRecalc = ZenveLor.enuRecalcChart.enuRecalcChartAll Then
             ApplyTemplate(True, True, CChartTemplate.enuTemplateUpdate.enuAll)
-        ElseIf nRecalc = ZenveLor.enuRecalcChart.enuRecalcPlot Then
+        ElseIf nRecalc = ZenveLor.enuRecalcChart.enuRecalcChartSystemPlot Then
             ' The plot is terminated before it is plotted again. Plots that draw a cloud mark the
             ' whole chart dirty, while other plots only refresh the picture. oPlot must be
             ' non-null here, and its child must be a CPlottableBase, or the cast throws
@@ -221,32 +221,32 @@ Partial Public Class CChart
         Get
             'Return the basic palette of colors for the picture control
             Select Case nPaletteIndex
-                Case ZenveLor.enuPCDPalette.auxMarkerSymbol
+                Case ZenveLor.enuPCDPalette.enuPalAsstlines
                     Return RGB(0, 127, 0)
 
-                Case ZenveLor.enuPCDPalette.leftMarkerSymbol
+                Case ZenveLor.enuPCDPalette.enuPalAsstbuytag
                     Return RGB(255, 0, 0)
 
-                Case ZenveLor.enuPCDPalette.rightMarkerSymbol
+                Case ZenveLor.enuPCDPalette.enuPalAsstselltag
                     Return RGB(0, 0, 255)
 
-                Case ZenveLor.enuPCDPalette.chevronColor
+                Case ZenveLor.enuPCDPalette.enuPalOverlayplot
                     Return RGB(0, 255, 255)
 
-                Case ZenveLor.enuPCDPalette.backgroundColor
+                Case ZenveLor.enuPCDPalette.enuPalBackground
                     Return mlColorBackground
 
-                Case ZenveLor.enuPCDPalette.axesColor
+                Case ZenveLor.enuPCDPalette.enuPalScale
                     'Use gray - if the background color is gray, use silver
                     Return modUtility.TIIf((mlColorBackground And &HFFFFFF) = &H808080, &HC0C0C0, &H808080)
 
-                Case ZenveLor.enuPCDPalette.textColor
+                Case ZenveLor.enuPCDPalette.enuPalScaleText
                     Return mlColorText
 
-                Case ZenveLor.enuPCDPalette.dataTextColor
+                Case ZenveLor.enuPCDPalette.enuPalSidTxt
                     Return RGB(0, 0, 255)
 
-                Case ZenveLor.enuPCDPalette.attentionMarkerColor 'Marks attention location.
+                Case ZenveLor.enuPCDPalette.enuPalGraphAlert 'Marks attention location.
                     Return mlColorText
 
                 Case Else
@@ -305,20 +305,20 @@ Partial Public Class CChart
         Dim nArea As enuChartArea = enuChartArea.enuChartAreaZMin
 
         Select Case nChartZone
-            Case ZenveLor.enuPCDChartZone.enuChartZonePrice
+            Case ZenveLor.enuPCDChartZone.enuChartZonePricePlot
                 nArea = enuChartArea.enuChartAreaPrice
             Case ZenveLor.enuPCDChartZone.enuChartZonePriceScale
                 nArea = enuChartArea.enuChartAreaPriceScale
-            Case ZenveLor.enuPCDChartZone.enuChartZoneVolume
+            Case ZenveLor.enuPCDChartZone.enuChartZoneVolumePlot
                 nArea = enuChartArea.enuChartAreaVolume
             Case ZenveLor.enuPCDChartZone.enuChartZoneVolumeScale
                 nArea = enuChartArea.enuChartAreaVolumeScale
             ' All sixteen full-plot zones map to the one shared full-plot area, and all scale
             ' zones map to the one shared scale area. Zones not listed here fall through to
             ' enuChartAreaZMin.
-            Case ZenveLor.enuPCDChartZone.enuChartZoneFullPlot1 To ZenveLor.enuPCDChartZone.enuChartZoneFullPlot16
+            Case ZenveLor.enuPCDChartZone.enuChartZonePlot1 To ZenveLor.enuPCDChartZone.enuChartZonePlot16
                 nArea = enuChartArea.enuChartAreaFullPlot
-            Case ZenveLor.enuPCDChartZone.enuChartZoneFullPlotScale1 To ZenveLor.enuPCDChartZone.enuChartZoneFullPlotScale16
+            Case ZenveLor.enuPCDChartZone.enuChartZonePlotScale1 To ZenveLor.enuPCDChartZone.enuChartZonePlotScale16
                 nArea = enuChartArea.enuChartAreaFullPlotScale
             Case CType(-1, ZenveLor.enuPCDChartZone)
                 nArea = enuChartArea.enuChartAreaZMin
@@ -369,7 +369,7 @@ Partial Public Class CChart
         If nPlotNum = -1 Then
             ' When every area is taken, further plots share FullPlot16 and its count keeps rising.
             ' Each call should be matched by one ReleasePlotArea.
-            nPlotNum = ZenveLor.enuPCDChartZone.enuChartZoneFullPlot16
+            nPlotNum = ZenveLor.enuPCDChartZone.enuChartZonePlot16
         End If
 
         'Assign the scale's use
@@ -391,8 +391,8 @@ Partial Public Class CChart
     Private Sub ReleasePlotArea(ByVal nPlotArea As ZenveLor.enuPCDChartZone) Implements ZenveLor.IOTPicture.ReleasePlotArea
         ' Zones outside FullPlot1 to FullPlot16 are ignored. The resize and redraw below then do
         ' not happen either.
-        If nPlotArea < ZenveLor.enuPCDChartZone.enuChartZoneFullPlot1 Or _
-           nPlotArea > ZenveLor.enuPCDChartZone.enuChartZoneFullPlot16 Then
+        If nPlotArea < ZenveLor.enuPCDChartZone.enuChartZonePlot1 Or _
+           nPlotArea > ZenveLor.enuPCDChartZone.enuChartZonePlot16 Then
             Exit Sub
         End If
 
@@ -432,12 +432,12 @@ Partial Public Class CChart
     Private Property PriceScalePosition() As ZenveLor.enuPriceScalePosition Implements ZenveLor.IOTPicture.PriceScalePosition
         Get
             ' The getter reports Left or None and never any other position.
-            PriceScalePosition = CType(modUtility.TIIf(mbScaleAtLeft, ZenveLor.enuPriceScalePosition.hooPriceScalePositionLeft, ZenveLor.enuPriceScalePosition.hooPriceScalePositionNone), ZenveLor.enuPriceScalePosition)
+            PriceScalePosition = CType(modUtility.TIIf(mbScaleAtLeft, ZenveLor.enuPriceScalePosition.enuPriceScaleLeft, ZenveLor.enuPriceScalePosition.enuPriceScaleRight), ZenveLor.enuPriceScalePosition)
         End Get
         Set(ByVal Value As ZenveLor.enuPriceScalePosition)
             ' Only None is accepted, and setting it changes nothing. Any other value raises
             ' E_NOTIMPL.
-            If Not Value = ZenveLor.enuPriceScalePosition.hooPriceScalePositionNone Then Err.Raise(&H80004001, "CChart.IOTPicture_PriceScalePosition (Let)", "Automation error: not implemented.")
+            If Not Value = ZenveLor.enuPriceScalePosition.enuPriceScaleRight Then Err.Raise(&H80004001, "CChart.IOTPicture_PriceScalePosition (Let)", "Automation error: not implemented.")
 
         End Set
     End Property
@@ -598,13 +598,13 @@ Partial Public Class CChart
             Dim nWidth As Integer
             Try
                 'Reserve room for each term whose Fibonacci levels are shown
-                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuShortTerm) Then
+                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermShort) Then
                     nWidth = mnFIBAREAWIDTHPX
                 End If
-                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuIntermediateTerm) Then
+                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermMedium) Then
                     nWidth = nWidth + mnFIBAREAWIDTHPX
                 End If
-                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuLongTerm) Then
+                If modMain.goPatternMgr.FibonacciEnabled(ZenveLor.enuTerm.enuTermLong) Then
                     nWidth = nWidth + mnFIBAREAWIDTHPX
                 End If
                 FibonacciWidth = nWidth

@@ -50,7 +50,7 @@ Partial Public Class CChart
             End If
 
             If goGlobals.AutoTesting Then
-                If oSystemPlot.PlotType = enuPlotType.enuPlotTypeGraph AndAlso oSystemPlot.PlotArea = enuPCDChartZone.enuPCDCZ_Indicator_1 Then
+                If oSystemPlot.PlotType = enuPlotType.enuPlotTypeIndicator AndAlso oSystemPlot.PlotArea = enuPCDChartZone.enuChartZonePlot1 Then
                     If oPlottable.NumLines > 1 Then
                         oCustomPlot = DirectCast(oSystemPlot, CSystemPlot)
                         oCustomPlot.Testing = True
@@ -72,7 +72,7 @@ Partial Public Class CChart
                 nChartArea = CType(TIIf(oSystemPlot.PlotArea = -1, enuChartArea.enuPrimaryChart, oSystemPlot.PlotArea), enuChartArea)
                 moTemplate.UpdatePlotArea(oSystemPlot.ProgID, lPlotID, CType(nChartArea, enuPCDChartZone))
 
-                If oPlottable.PlotType = enuPlotTypePattern Then
+                If oPlottable.PlotType = enuPlotType.enuPlotTypePatterns Then
                     matPlotInfo(nChartArea).colPlottable.Add(oSystemPlot.GetChild)
                 Else
                     matPlotInfo(nChartArea).colPlottable.Add(oPlottable)
@@ -108,7 +108,7 @@ Partial Public Class CChart
             If (Not String.IsNullOrEmpty(oPlottable.Symbol)) AndAlso (moDP IsNot Nothing) Then
                 If Not mcolPlotsCustomSymbols.ContainsKey(oPlottable.Symbol) Then
                     Dim oCustomItemDP As ZenveLor.CNSDPBase
-                    oCustomItemDP = DirectCast(moDP, ZenveLor.CNSDPBase).GetDPEx(oPlottable.Symbol, String.Empty, String.Empty, ZenveLor.enuSymbolType.enuSymbolTypeUnknown, mnPeriodicity, mnCompression)
+                    oCustomItemDP = DirectCast(moDP, ZenveLor.CNSDPBase).GetDPEx(oPlottable.Symbol, String.Empty, String.Empty, ZenveLor.enuSymbolType.enuSymbolTypeInvalid, mnPeriodicity, mnCompression)
                     If oCustomItemDP Is Nothing Then
                         mcolPlotsCustomSymbols.Add(oPlottable.Symbol, Nothing)
                     Else
@@ -140,7 +140,7 @@ Partial Public Class CChart
             End If
 
             If goGlobals.AutoTesting Then
-                If oSystemPlot.PlotType = enuPlotType.enuPlotTypeGraph AndAlso oSystemPlot.PlotArea = enuPCDChartZone.enuPCDCZ_Indicator_1 Then
+                If oSystemPlot.PlotType = enuPlotType.enuPlotTypeIndicator AndAlso oSystemPlot.PlotArea = enuPCDChartZone.enuChartZonePlot1 Then
                     If oPlottable.NumLines > 1 Then
                         oCustomPlot = DirectCast(oSystemPlot, CSystemPlot)
                         oCustomPlot.Testing = True
@@ -170,7 +170,7 @@ Partial Public Class CChart
 
             ' Pattern plots are recorded through the system plot's child. Every other type is
             ' recorded through the plottable passed in.
-            If oPlottable.PlotType = enuPlotTypePattern Then
+            If oPlottable.PlotType = enuPlotType.enuPlotTypePatterns Then
                 matPlotInfo(nChartArea).colPlottable.Add(oSystemPlot.GetChild)
             Else
                 matPlotInfo(nChartArea).colPlottable.Add(oPlottable)
@@ -231,7 +231,7 @@ Partial Public Class CChart
 			If Not moActiveGraph Is Nothing Then
 
 				EditActiveGraph = True
-				If moActiveGraph.Type = enuGraphType.enuGraphTypeListBox Then
+				If moActiveGraph.Type = enuGraphType.enuGraphTypeSystem Then
 					Dim oSystemPlot As IOTSystemPlotEx
 					For Each oSystemPlot In mcolPlots
 						If oSystemPlot.Selected = True Then
@@ -264,10 +264,10 @@ Partial Public Class CChart
         Dim sResults As String
         Dim aFailedCompileErrors() As CIDE.VBAErrorMsg
         Dim sMsg As String
-        goIDE.DeleteScript(sIndicatorName, enumVBAScriptType.enumVBAScript_IndicatorFunction, String.Empty, True)
+        goIDE.DeleteScript(sIndicatorName, enumVBAScriptType.enuQuickIndicator, String.Empty, True)
         ' All template projects are recompiled after the delete. Any non-blank text left in
         ' sResults is reported as compile errors.
-        CIDE.GetInstance().Compile(enuVBACompileProject.enuVBACompileProject_AllProjectsInTemplates, "", False, False, False, True, #12:00:00 AM#, sResults)
+        CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileAllColorCharts, "", False, False, False, True, #12:00:00 AM#, sResults)
 
 
         ' Null or whitespace-only results mean no message is shown.
@@ -326,7 +326,7 @@ Partial Public Class CChart
                 goOTProcessCallback.PreventShadows(True)
                 Exit Sub
 
-            ElseIf oSystemPlot.PlotType = enuPlotType.enuPlotTypeStop Then
+            ElseIf oSystemPlot.PlotType = enuPlotType.enuPlotTypeStops Then
 
                 ' Stop plots open the trades category of the template editor, not the plot
                 ' settings form. Plot types other than plottable, stop and pattern are ignored.
@@ -334,7 +334,7 @@ Partial Public Class CChart
 
                 Exit Sub
 
-            ElseIf oSystemPlot.PlotType = enuPlotType.enuPlotTypePattern Then
+            ElseIf oSystemPlot.PlotType = enuPlotType.enuPlotTypePatterns Then
 
                 goOTProcessCallback.EditPatterns()
 
@@ -441,12 +441,12 @@ Partial Public Class CChart
 
         ' The chart holds at most one pattern plot. With bUpdateOnly it is only refreshed, never
         ' created.
-        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypePattern)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypePatterns)
 
         If oSystemPlot Is Nothing And bUpdateOnly Then
             Exit Sub
         ElseIf oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypePattern, "DrawPatterns", enuPCDChartZone.enuPCDCZ_PrimaryChart)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypePatterns, "DrawPatterns", enuPCDChartZone.enuChartZoneNone)
             mcolPlots.Add(oSystemPlot)
         Else
             ' An existing plot is terminated before the redraw. With bDraw False it stays
@@ -467,12 +467,12 @@ Partial Public Class CChart
         If moAnalyze Is Nothing Then Exit Sub
 
         ' Same rules as DrawPatterns, for the single stop plot.
-        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeStop)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeStops)
 
         If oSystemPlot Is Nothing And bUpdateOnly Then
             Exit Sub
         ElseIf oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeStop, "DrawStops", enuPCDChartZone.enuPCDCZ_PrimaryChart)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeStops, "DrawStops", enuPCDChartZone.enuChartZoneNone)
             mcolPlots.Add(oSystemPlot)
         Else
             oSystemPlot.Terminate(True)
@@ -491,12 +491,12 @@ Partial Public Class CChart
         If moAnalyze Is Nothing Then Exit Sub
 
         ' Same rules as DrawPatterns, for the single trade-plan plot.
-        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeTrade)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeTradePlans)
 
         If oSystemPlot Is Nothing And bUpdateOnly Then
             Exit Sub
         ElseIf oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeTrade, "DrawTradePlan", enuPCDChartZone.enuPCDCZ_PrimaryChart)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeTradePlans, "DrawTradePlan", enuPCDChartZone.enuChartZoneNone)
             mcolPlots.Add(oSystemPlot)
         Else
             oSystemPlot.Terminate(True)
@@ -519,13 +519,13 @@ Partial Public Class CChart
         Else
             ' Without a data provider the plot gets the default periodicity and a compression of
             ' 1.
-            oSystemPlot.Initialize(CType(Me, IOTGraphManager), CType(moDP, IOTDP), enuPeriodicity.enuPeriodicityDefault, 1, sCaption, nPlotType, nChartZone)
+            oSystemPlot.Initialize(CType(Me, IOTGraphManager), CType(moDP, IOTDP), enuPeriodicity.enuPeriodDaily, 1, sCaption, nPlotType, nChartZone)
         End If
 
         ' matPlotInfo is indexed with chart-zone values here and with chart-area values in
         ' AddPlottable, so both enums must share numbering. Only zones from Indicator_1 up to, but
         ' not including, Custom are counted.
-        If nChartZone >= enuPCDChartZone.enuPCDCZ_Indicator_1 And nChartZone < enuPCDChartZone.enuPCDCZ_Custom Then
+        If nChartZone >= enuPCDChartZone.enuChartZonePlot1 And nChartZone < enuPCDChartZone.enuChartZonePlotScale1 Then
             matPlotInfo(nChartZone).bVisible = True
             matPlotInfo(nChartZone).nNumPlots = matPlotInfo(nChartZone).nNumPlots + 1
             ' Only the first plot in a zone sets its height. For example, mnNumFullPlots = 3 gives
@@ -606,7 +606,7 @@ Partial Public Class CChart
                 ' have reference not equal and hence even though they were equal in the field comparison false is  return
                 ' by underlying function.
                 ' Before this logic ChangeUniverse was not resetting at time load template on other screen.
-                If .ProgID = oSystemPlot.ProgID And .Type = oSystemPlot.PlotType And (.PlotArea = oSystemPlot.PlotArea Or .PlotArea = enuPCDChartZone.enuPCDCZ_None) _
+                If .ProgID = oSystemPlot.ProgID And .Type = oSystemPlot.PlotType And (.PlotArea = oSystemPlot.PlotArea Or .PlotArea = enuPCDChartZone.enuChartZoneNone) _
                     AndAlso .Plottable.CompareTo(CType(oSystemPlot.GetChild, ZenveLor.IZalviRo)) = 0 Then
                     Call oPlotTemplate.Dispose()
                     Return lPlotNum
@@ -624,7 +624,7 @@ Partial Public Class CChart
 
     Private Function IsSignalsBasedPlot(ByVal oPlot As IOTSystemPlotEx) As Boolean
 
-        If oPlot.PlotType = enuPlotType.enuPlotTypeStop Or oPlot.PlotType = enuPlotType.enuPlotTypePattern Then
+        If oPlot.PlotType = enuPlotType.enuPlotTypeStops Or oPlot.PlotType = enuPlotType.enuPlotTypePatterns Then
             IsSignalsBasedPlot = True
         Else
             ' A plot without a child, or whose child is not an IZalviRo, counts as data-based.
@@ -690,7 +690,7 @@ Partial Public Class CChart
 		moPicture.Line(0S, fX1, fY1, fX2, fY2, lColor)
         ' The line style is reset to solid after each line, so a dashed style never leaks into
         ' later drawing.
-        moPicture.LineStyle = enuLineStyle.enuLineSolid
+        moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
 		Return True
 
 	End Function

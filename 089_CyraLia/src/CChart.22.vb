@@ -52,7 +52,7 @@ Partial Public Class CChart
             oMenu("mnuRemoveSymbol").Enabled = goWorld.IsSymbolsListEditable
             oMenu.AddItem(TL("&Reload Data"), "mnuReloadData", False)
 
-            If goGlobals.Mode = enuMode.ModeRealTime Then
+            If goGlobals.Mode = enuMode.REAL_MODE Then
                 If goWorld IsNot Nothing AndAlso goWorld.IsRTProfile Then
                     If moRTData IsNot Nothing Then
                         If moRTData.AllSessions Then
@@ -193,8 +193,8 @@ Partial Public Class CChart
             If bSingleGraphSelected Then
                 ' Only ZigZag, trendline, support and Rule of Eights graphs can serve as alert
                 ' lines. For any other selected graph the item stays disabled.
-                If (oGraph.Type = enuGraphType.ZigZag Or oGraph.Type = enuGraphType.TrendLine Or
-                        oGraph.Type = enuGraphType.Support Or oGraph.Type = enuGraphType.Eights) And bSingleGraphSelected Then
+                If (oGraph.Type = enuGraphType.enuGraphTypeZigZag Or oGraph.Type = enuGraphType.enuGraphTypeLine Or
+                        oGraph.Type = enuGraphType.enuGraphTypeSupport Or oGraph.Type = enuGraphType.enuGraphTypeEights) And bSingleGraphSelected Then
                     oChartMenu.Menu("mnuSetAsAlertLine").Enabled = True
                     ' The caption toggles with GP_AlertAcrossPane. When the graph is already
                     ' an alert line, the same item offers to reset it.
@@ -227,7 +227,7 @@ Partial Public Class CChart
 
                 ' Bar-builder symbols and locked charts cannot be removed. This overrides the
                 ' editability set when the item was added.
-                If (moDP.SymbolType = enuSymbolType.SymbolTypeBarBuilder) OrElse mnLockType <> enuLockType.LockTypeNone Then
+                If (moDP.SymbolType = enuSymbolType.enuCustomBasket) OrElse mnLockType <> enuLockType.enuLockSymbolCurrent Then
                     oChartMenu.Menu("mnuRemoveSymbol").Enabled = False
                 End If
             Finally

@@ -448,7 +448,7 @@ Partial Public Class CChart
     End Sub
 
     Private Function IsDeleteGraph() As Boolean
-        If mnGraphMode = enuPCDGraphMode.enuDeleteGraph Then
+        If mnGraphMode = enuPCDGraphMode.enuGraphModeDelete Then
             IsDeleteGraph = True
         Else
             IsDeleteGraph = False
@@ -518,9 +518,9 @@ Partial Public Class CChart
                     ' Remove all of the plots with the exception of the News, Rec, Stock to speed up.
                     For Each oPlot In mcolPlots
                         'This will take too long, skipping
-                        If oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeTimeline And
-                            oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeStock And
-                            oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeRecommendation Then
+                        If oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeMeasurement And
+                            oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeNone And
+                            oPlot.PlotType <> ZenveLor.enuPlotType.enuPlotTypeFilter Then
 
                             ' Timeline, stock and recommendation plots are kept. Every other plot
                             ' is removed from the template.
@@ -556,7 +556,7 @@ Partial Public Class CChart
                         matPlotInfo(nCtr).nNumPlots = 0
                     Next nCtr
 
-                    DeleteAllGraphsInArea(ZenveLor.enuPCDChartZone.enuAllZone)
+                    DeleteAllGraphsInArea(ZenveLor.enuPCDChartZone.enuChartZoneNone)
 
                     mbDirtyGraphs = True
                     DrawGraphs()

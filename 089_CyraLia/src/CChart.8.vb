@@ -81,7 +81,7 @@ Partial Public Class CChart
             Dim oPlot As IOTSystemPlotEx
             ' Indexes matPlotInfo with zone values, so zone and area numbering must coincide over
             ' this range.
-            If Not (nPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nPlotArea <= enuPCDChartZone.enuChartZoneOscillator5) Then
+            If Not (nPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nPlotArea <= enuPCDChartZone.enuChartZonePlot16) Then
                 Exit Sub
             End If
             For Each oPlot In mcolPlots
@@ -119,12 +119,12 @@ Partial Public Class CChart
             ' Title means the bottom-most slot and Price the first plot slot. The same mapping is
             ' used by PaneMove.
             Select Case nPlotArea
-                Case enuPCDChartZone.enuTitle
-                    nPlotArea = enuPCDChartZone.enuChartZoneOscillator5
-                Case enuPCDChartZone.enuChartZonePrice
+                Case enuPCDChartZone.enuChartZoneVolumePlot
+                    nPlotArea = enuPCDChartZone.enuChartZonePlot16
+                Case enuPCDChartZone.enuChartZonePricePlot
                     nPlotArea = enuPCDChartZone.enuChartZonePlot1
             End Select
-            If nPlotArea < enuPCDChartZone.enuChartZonePlot1 Or nPlotArea > enuPCDChartZone.enuChartZoneOscillator5 Then
+            If nPlotArea < enuPCDChartZone.enuChartZonePlot1 Or nPlotArea > enuPCDChartZone.enuChartZonePlot16 Then
                 Exit Sub
             End If
             If matPlotInfo(nPlotArea).bVisible Then
@@ -160,7 +160,7 @@ Partial Public Class CChart
         Try
             Dim nDirection As Integer
             Dim eChartArea As enuChartArea
-            If Not (nFromPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nFromPlotArea <= enuPCDChartZone.enuChartZoneOscillator5) Then
+            If Not (nFromPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nFromPlotArea <= enuPCDChartZone.enuChartZonePlot16) Then
                 Exit Sub
             End If
             If matPlotInfo(nFromPlotArea).bVisible = False Then
@@ -168,12 +168,12 @@ Partial Public Class CChart
             End If
 
             Select Case nToPlotArea
-                Case enuPCDChartZone.enuChartZonePrice
+                Case enuPCDChartZone.enuChartZonePricePlot
                     nToPlotArea = enuPCDChartZone.enuChartZonePlot1
-                Case enuPCDChartZone.enuTitle
-                    nToPlotArea = enuPCDChartZone.enuChartZoneOscillator5
+                Case enuPCDChartZone.enuChartZoneVolumePlot
+                    nToPlotArea = enuPCDChartZone.enuChartZonePlot16
             End Select
-            If Not (nToPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nToPlotArea <= enuPCDChartZone.enuChartZoneOscillator5) Then
+            If Not (nToPlotArea >= enuPCDChartZone.enuChartZonePlot1 And nToPlotArea <= enuPCDChartZone.enuChartZonePlot16) Then
                 Exit Sub
             End If
             ' Moving a pane onto itself would still run the park/shift cycle, so it is skipped.
@@ -463,7 +463,7 @@ Partial Public Class CChart
             End If
             bChanged = True
         ElseIf mnMouseClickArea = enuChartArea.enuChartAreaPrice Then   'Picturing moving vertical scale
-            If nButton = enuMouseButtons.enuLeftMouse And Not goGlobals.Mode = enuMode.enuModeVerthedge Then
+            If nButton = enuMouseButtons.enuLeftButton And Not goGlobals.Mode = enuMode.enuModeVerthedge Then
                 ' Vertical drag converts pixels to price units through the user/device height
                 ' ratio. Horizontal drag converts to records, with CInt(mlNumRec +
                 ' mfAdjustDateScale) records spanning the full dates width.
@@ -471,7 +471,7 @@ Partial Public Class CChart
                 bChanged = (Not fPriceOffsetSave = mfAdjustPriceOffset)
                 ' Rewind modes pan a separate Labmode offset so the normal date offset is left
                 ' intact.
-                If Not goGlobals.Mode = enuMode.enuModeRewind And Not goGlobals.Mode = enuMode.enuModeDeRewind Then
+                If Not goGlobals.Mode = enuMode.LAB_MODE And Not goGlobals.Mode = enuMode.LAB_MODE Then
                     mfAdjustDateOffset = mfAdjustDateOffset + CInt(mlNumRec + mfAdjustDateScale) * (fX - mfMouseX) / matScales(enuChartArea.enuChartAreaDates).tDevScale.fWidth
                     bChanged = bChanged Or (Not fDateOffsetSave = mfAdjustDateOffset)
                 Else
@@ -481,7 +481,7 @@ Partial Public Class CChart
             End If
         ElseIf mnMouseClickArea = enuChartArea.enuChartAreaPriceScale Then   'Picturing zooming vertical scale
             If Not goGlobals.Mode = enuMode.enuModeVerthedge Then
-                If nButton = enuMouseButtons.enuLeftMouse Then
+                If nButton = enuMouseButtons.enuLeftButton Then
                     fPriceScaleSave = mfAdjustPriceScale
                     ' A drag over the full price height changes the scale by 0.8, and the scale is
                     ' floored at -0.5.
@@ -494,7 +494,7 @@ Partial Public Class CChart
             End If
         ElseIf mnMouseClickArea = enuChartArea.enuChartAreaDates Then  'Picturing Zoom
             If Not goGlobals.Mode = enuMode.enuModeVerthedge Then
-                If nButton = enuMouseButtons.enuLeftMouse Then
+                If nButton = enuMouseButtons.enuLeftButton Then
                     fDateScaleSave = mfAdjustDateScale
                     'Changed Constant from 1000 to 500 to make vertedge zoom twice as fast
                     mfAdjustDateScale = mfAdjustDateScale + 500 * (fX - mfMouseX) / matScales(enuChartArea.enuChartAreaDates).tDevScale.fWidth
@@ -537,7 +537,7 @@ Partial Public Class CChart
             End If
         Next i
         ' In DeRewind mode the template is not given pane heights.
-        If Not goGlobals.Mode = enuMode.enuModeDeRewind Then
+        If Not goGlobals.Mode = enuMode.LAB_MODE Then
             moTemplate.SetPaneHeights(matPlotInfo(enuChartArea.enuChartAreaVolume).fHeightPercent, matPlotInfo(2).fHeightPercent, 16, fPlotHeights)
         End If
 
@@ -594,7 +594,7 @@ Partial Public Class CChart
     End Sub
 
     Private Function IsLeftMouseDown(nButton As enuMouseButtons) As Boolean
-        IsLeftMouseDown = (nButton = enuMouseButtons.enuLeftMouse)
+        IsLeftMouseDown = (nButton = enuMouseButtons.enuLeftButton)
     End Function
 
     Private Function IsMouseClickSystemButtons(nChartArea As enuChartArea) As Boolean
@@ -613,11 +613,11 @@ Partial Public Class CChart
             ' rectangle graphs, which may extend past the data.
             If fTBO < moDP.TBO(0) Or fTBO > moDP.TBO(moDP.NumRec - 1) Then
                 If Not moActiveGraph Is Nothing Then
-                    If moActiveGraph.Type = enuGraphType.enuGraphTypeSelection Then
+                    If moActiveGraph.Type = enuGraphType.enuGraphTypeRay Then
                         Exit Sub
-                    ElseIf moActiveGraph.Type = enuGraphType.enuGraphTypeScroll Then
+                    ElseIf moActiveGraph.Type = enuGraphType.enuGraphTypeVLine Then
                         Exit Sub
-                    ElseIf moActiveGraph.Type = enuGraphType.enuGraphTypeRect Then
+                    ElseIf moActiveGraph.Type = enuGraphType.enuGraphTypeRectangle Then
                         Exit Sub
                     End If
                 End If

@@ -241,7 +241,7 @@ continue_for:
             For Each oPlot As IOTSystemPlotEx In mcolPlots
 
                 'ignore the plots that don't respond to mouse events
-                If oPlot.PlotType = enuPlotType.enuPlotPattern Then GoTo continue_for
+                If oPlot.PlotType = enuPlotType.enuPlotTypePatterns Then GoTo continue_for
 
                 If ((oPlot.PlotArea = nChartArea) AndAlso oPlot.MouseHandled(fX, fY, tgScale.fOriginX, tgScale.fOriginY, tgScale.fWidth, tgScale.fHeight)) Then
                     oPlot.Selected = True
@@ -359,9 +359,9 @@ continue_for:
         If (oSystemPlot.PlotArea = nChartArea) Then Exit Sub
 
         'Dont toggle a plot which is a fill AddIn
-        If (oSystemPlot.PlotType = enuPlotType.enuStopsFill) Then Exit Sub
-        If (oSystemPlot.PlotType = enuPlotType.enuPlotPattern) Then Exit Sub
-        If (oSystemPlot.PlotType = enuPlotType.enuPlotBrokerage) Then Exit Sub
+        If (oSystemPlot.PlotType = enuPlotType.enuPlotTypeStops) Then Exit Sub
+        If (oSystemPlot.PlotType = enuPlotType.enuPlotTypePatterns) Then Exit Sub
+        If (oSystemPlot.PlotType = enuPlotType.enuPlotTypeTradePlans) Then Exit Sub
 
         'Toggle only applies to indicators and systems 
         If (nChartArea >= enuChartArea.enuChartAreaPane1 And nChartArea <= enuChartArea.enuChartAreaPane16 Or nChartArea = enuChartArea.enuChartAreaPrice Or nChartArea = enuChartArea.enuChartAreaVolume) = 0 Then Exit Sub
@@ -386,7 +386,7 @@ continue_for:
         oSystemPlot.Terminate(True)
 
         'Make area available
-        IOTPicture_ReleasePlotArea(oSystemPlot.PlotArea)
+        ReleasePlotArea(oSystemPlot.PlotArea)
 
         ' The old area was released above while PlotArea still held it, so that step must stay
         ' before the reassignment. Only pane targets count toward nNumPlots; price and volume do
@@ -510,10 +510,10 @@ continue_for:
 
             Select Case oSystemPlot.PlotType
 
-                Case enuPlotType.enuPlotFinancialOscilator
+                Case enuPlotType.enuPlotTypeFilter
                     'Do nothing.  System plots explicitly created by user
 
-                Case enuPlotType.enuPlotIndicator
+                Case enuPlotType.enuPlotTypeIndicator
                     oIndicator = DirectCast(oSystemPlot.GetChild, CIndicatorBase)
 
                     ' LibraryID 0 needs no authorization; any other library must be authorized or
@@ -539,7 +539,7 @@ continue_for:
                             ' parameter list, a minimum below the maximum and a positive
                             ' increment. When those checks fail the indicator is plotted normally
                             ' below. A heatmap parameter of any other type plots nothing.
-                            If (oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypeNumeric OrElse oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypeInteger OrElse oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypePeriodicity) Then
+                            If (oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypeFloat OrElse oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypeInteger OrElse oIndicator.ParameterType(oIndicator.HeatmapParameterIndex) = enuParamType.enuParamTypePeriod) Then
                                 'Array that will be passed to heatmap Plot Value                        
                                 fValuesHighestYValue = New SortedList(Of Single, Single())()
 
@@ -709,12 +709,12 @@ continue_for:
 
                 ' Measurements use moDP directly, with no AdjustDP and no library authorization
                 ' check.
-                Case enuPlotType.enuPlotMeasurement
+                Case enuPlotType.enuPlotTypeMeasurement
                     oMeasure = DirectCast(oSystemPlot.GetChild, CMeasurementBase)
                     oMeasure.Plot(moDP, New CIndicatorLib, oSystemPlot)
 
 
-                Case enuPlotType.enuPlotSystem
+                Case enuPlotType.enuPlotTypeSystem
                     oSystem = DirectCast(oSystemPlot.GetChild, CSystemBase)
 
                     If (oSystem.LibraryID = 0 OrElse goSecurity.AuthorizedSystem(oSystem.LibraryID)) Then
@@ -732,10 +732,10 @@ continue_for:
                     End If
 
                 ' This plot type draws nothing here.
-                Case enuPlotType.enuVotedSignalsLine
+                Case enuPlotType.enuPlotTypeSystem
 
 
-                Case enuPlotType.enuPlotPattern
+                Case enuPlotType.enuPlotTypePatterns
 
                     ' A key stored by PlotSpecificPattern plots that single pattern between its
                     ' stored dates. Otherwise patterns are plotted from the first to the last
@@ -747,7 +747,7 @@ continue_for:
                         goPatternMgr.PlotPatterns(goWorld.Name, moDP, New VTIndi110.CIndicatorLib(), oSystemPlot, moTemplate.PatternPowerToolbar, moDP.Date(0), moDP.Date(moDP.NumRec - 1), "", "")
                     End If
 
-                Case enuPlotType.enuStopsFill
+                Case enuPlotType.enuPlotTypeStops
                     'Brand Stops Fill Logic
                     If Not oVoteSignals Is Nothing Then
                         oSymbol = New CSymbol
@@ -763,7 +763,7 @@ continue_for:
 
                     End If
 
-                Case enuPlotType.enuPlotBrokerage
+                Case enuPlotType.enuPlotTypeTradePlans
                     goBrokerManager.DrawIntoBuffers(moDP, oSystemPlot, msChartID)
 
 

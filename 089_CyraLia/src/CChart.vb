@@ -74,7 +74,7 @@ Partial Public Class CChart
     Set(ByVal nGraphMode As enuPCDGraphMode)
       ' This tests the old mode before it is replaced, so Done runs whenever a drawing tool is
       ' left, including a switch straight to another tool.
-      If mnGraphMode <> enuPCDGraphMode.enuPCDGraphSelect Then
+      If mnGraphMode <> enuPCDGraphMode.enuGraphModeNone Then
         goMouse.Done()
       End If
       mnGraphMode = nGraphMode
@@ -83,24 +83,24 @@ Partial Public Class CChart
       Select Case mnGraphMode
         ' Select and any mode not listed build no stream, so the current mouse icon stays as it
         ' was.
-        Case enuPCDGraphMode.enuPCDGraphSelect
-        Case enuPCDGraphMode.enuPCDGraphText
+        Case enuPCDGraphMode.enuGraphModeNone
+        Case enuPCDGraphMode.enuGraphModeText
           oCursorStream = New MemoryStream(My.Resources.Drawing_Text)
-        Case enuPCDGraphMode.enuPCDGraphTrendLine, enuPCDGraphMode.enuPCDGraphHorizontalLine, enuPCDGraphMode.enuPCDGraphVerticalLine, _
-             enuPCDGraphMode.enuPCDGraphParallelLine, enuPCDGraphMode.enuPCDGraphRectangle, enuPCDGraphMode.enuPCDGraphEllipse, _
-             enuPCDGraphMode.enuPCDGraphFibRetracement, enuPCDGraphMode.enuPCDGraphFibFan, enuPCDGraphMode.enuPCDGraphFibExtension, _
-             enuPCDGraphMode.enuPCDGraphFibTimeZones, enuPCDGraphMode.enuPCDGraphFibArc, enuPCDGraphMode.enuPCDGraphGannBox, _
-             enuPCDGraphMode.enuPCDGraphGannFan, enuPCDGraphMode.enuPCDGraphPitchfork, enuPCDGraphMode.enuPCDGraphSpeedLines, _
-             enuPCDGraphMode.enuPCDGraphCycleLines, enuPCDGraphMode.enuPCDGraphRegressionChannel, enuPCDGraphMode.enuPCDGraphArrow, _
-             enuPCDGraphMode.enuPCDGraphRayLine, enuPCDGraphMode.enuPCDGraphPolyline, enuPCDGraphMode.enuPCDGraphTriangle, _
-             enuPCDGraphMode.enuPCDGraphErrorChannel, enuPCDGraphMode.enuPCDGraphStdDevChannel, enuPCDGraphMode.enuPCDGraphRaffChannel, _
-             enuPCDGraphMode.enuPCDGraphMeasure
+        Case enuPCDGraphMode.enuGraphModeLine, enuPCDGraphMode.enuGraphModeSupport, enuPCDGraphMode.enuGraphModeVLine, _
+             enuPCDGraphMode.enuGraphModeParallelLines, enuPCDGraphMode.enuGraphModeRectangle, enuPCDGraphMode.enuGraphModeEllipse, _
+             enuPCDGraphMode.enuGraphModeFibonacciRetracement, enuPCDGraphMode.enuGraphModeRewardRisk, enuPCDGraphMode.enuGraphModeFibonacciExt, _
+             enuPCDGraphMode.enuGraphModeTironeLevels, enuPCDGraphMode.enuGraphModeFibonacciArc, enuPCDGraphMode.enuGraphModeArc, _
+             enuPCDGraphMode.enuGraphModeGannFan, enuPCDGraphMode.enuGraphModePitchfork, enuPCDGraphMode.enuGraphModeSegment, _
+             enuPCDGraphMode.enuGraphModeCycleLines, enuPCDGraphMode.enuGraphModeRegressionChannel, enuPCDGraphMode.enuGraphModeArrow, _
+             enuPCDGraphMode.enuGraphModeRay, enuPCDGraphMode.enuGraphModeEights, enuPCDGraphMode.enuGraphModeAlert, _
+             enuPCDGraphMode.enuGraphModeSupResAlert, enuPCDGraphMode.enuGraphModeEightsAlert, enuPCDGraphMode.enuGraphModeInRange, _
+             enuPCDGraphMode.enuGraphModeOutRange
           oCursorStream = New MemoryStream(My.Resources.Drawing_Line)
-        Case enuPCDGraphMode.enuPCDGraphFulcrum
+        Case enuPCDGraphMode.enuGraphModeFulcrum
           oCursorStream = New MemoryStream(My.Resources.Drawing_Fulcrum)
-        Case enuPCDGraphMode.enuPCDGraphBuySignal, enuPCDGraphMode.enuPCDGraphSellSignal, enuPCDGraphMode.enuPCDGraphExitBuySignal, enuPCDGraphMode.enuPCDGraphExitSellSignal
+        Case enuPCDGraphMode.enuGraphModeLongSignal, enuPCDGraphMode.enuGraphModeShortSignal, enuPCDGraphMode.enuGraphModeReinforcingLongSignal, enuPCDGraphMode.enuGraphModeReinforcingShortSignal
           oCursorStream = New MemoryStream(My.Resources.Drawing_Signal)
-        Case enuPCDGraphMode.enuPCDGraphDelete
+        Case enuPCDGraphMode.enuGraphModeDelete
           oCursorStream = New MemoryStream(My.Resources.Drawing_Delete)
       End Select
       If oCursorStream IsNot Nothing Then
@@ -283,7 +283,7 @@ Partial Public Class CChart
       IGalmeLia_DP = moRTData.DPObject(nPeriodicity, nCompression)
     End Get
   End Property
-  Private moTemplate As CChartTemplate
+  Private WithEvents moTemplate As CChartTemplate
   '++++++++++++++++++
   Private Property IGalmeLia_Template() As Object Implements IGalmeLia.Template
     Get
@@ -468,8 +468,8 @@ Partial Public Class CChart
     ' Only the isf zone range, the outer chart scale through right margin range, and the working,
     ' header, footer and export areas are accepted. Any other zone raises the not-implemented
     ' error.
-    If Not ((nChartZone >= ZenveLor.enuPCDChartZone.enuPCDZoneisf And nChartZone <= ZenveLor.enuPCDChartZone.enuPCDInnerMarginIsf) Or (nChartZone >= ZenveLor.enuPCDChartZone.enuPCDOuterChartScale And nChartZone <= ZenveLor.enuPCDChartZone.enuPCDRightMargin) Or _
-     nChartZone = ZenveLor.enuPCDChartZone.enuPCDWorkingArea Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDHeader Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDFooter Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDExportArea) Then
+    If Not ((nChartZone >= ZenveLor.enuPCDChartZone.enuChartZonePricePlot And nChartZone <= ZenveLor.enuPCDChartZone.enuChartZoneChevron) Or (nChartZone >= ZenveLor.enuPCDChartZone.enuChartZonePricePlot And nChartZone <= ZenveLor.enuPCDChartZone.enuChartZoneChevron) Or _
+     nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot) Then
       Err.Raise(-2147467263, "CChart.IOTPicture_CreateScale", "Automation error: not implemented for this area: " & CStr(CInt(nChartZone)))
     End If
     Dim lScale As Integer
@@ -513,8 +513,8 @@ Partial Public Class CChart
   '     area in the left margin when using PRIMARY scale color
   '++++++++++++++******
   Private Function IOTPicture_SetChartAreaUserScaleFrom(ByVal nChartZone As ZenveLor.enuPCDChartZone, ByVal nFromScale As Integer) As Boolean Implements IOTPicture.SetChartAreaUserScaleFrom
-    If Not ((nChartZone >= ZenveLor.enuPCDChartZone.enuPCDZoneisf And nChartZone <= ZenveLor.enuPCDChartZone.enuPCDInnerMarginIsf) Or (nChartZone >= ZenveLor.enuPCDChartZone.enuPCDOuterChartScale And nChartZone <= ZenveLor.enuPCDChartZone.enuPCDRightMargin) Or _
-     nChartZone = ZenveLor.enuPCDChartZone.enuPCDWorkingArea Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDHeader Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDFooter Or nChartZone = ZenveLor.enuPCDChartZone.enuPCDExportArea) Then
+    If Not ((nChartZone >= ZenveLor.enuPCDChartZone.enuChartZonePricePlot And nChartZone <= ZenveLor.enuPCDChartZone.enuChartZoneChevron) Or (nChartZone >= ZenveLor.enuPCDChartZone.enuChartZonePricePlot And nChartZone <= ZenveLor.enuPCDChartZone.enuChartZoneChevron) Or _
+     nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot Or nChartZone = ZenveLor.enuPCDChartZone.enuChartZonePricePlot) Then
       Err.Raise(-2147467263, "CChart.IOTPicture_SetChartAreaPrimaryScaleFrom", "Automation error: not implemented for this area: " & CStr(CInt(nChartZone)))
     End If
     Dim lScale As Integer
@@ -534,7 +534,7 @@ Partial Public Class CChart
       IOTPicture_SetChartAreaUserScaleFrom = False
     Else
       'Even if this area isn't used in the chart, we can still use it for editing
-      If matScales(nFromScale).nChartZone >= ZenveLor.enuPCDChartZone.enuPCDZoneisf And matScales(nFromScale).nChartZone <= ZenveLor.enuPCDChartZone.enuPCDInnerMarginIsf Then
+      If matScales(nFromScale).nChartZone >= ZenveLor.enuPCDChartZone.enuChartZonePricePlot And matScales(nFromScale).nChartZone <= ZenveLor.enuPCDChartZone.enuChartZoneChevron Then
         matScales(CInt(nChartZone)).tUserScale = matScales(nFromScale).tUserScale
         matScales(CInt(nChartZone)).bUseThisScale = True
         matScales(nFromScale).bUseThisScale = True

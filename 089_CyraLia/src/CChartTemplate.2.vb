@@ -14,7 +14,7 @@ Partial Public Class CChartTemplate
     ''' Pane, area and zone changes only mark the template as changed; unlike the rule handlers
     ''' below, they raise no event and do not refresh.
     ''' </summary>
-    Private Sub moColorChart_AreaDeleted(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal sArea As String)
+    Private Sub moColorChart_AreaDeleted(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal sArea As String) Handles moColorChart.AreaDeleted
 
         ' Declared before Try so that it is in scope in both the When filter and the Catch block.
         Dim sNativeStackTrace As String = String.Empty
@@ -33,7 +33,7 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_PaneAdded(ByVal oColorChart As CColorChart, ByVal nIndex As Integer)
+    Private Sub moColorChart_PaneAdded(ByVal oColorChart As CColorChart, ByVal nIndex As Integer) Handles moColorChart.PaneAdded
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -47,22 +47,7 @@ Partial Public Class CChartTemplate
         End Try
     End Sub
 
-    Private Sub moColorChart_ChartZoneChanged(ByVal nPaneIndex As Integer, ByVal nOldChartZone As enuPCDChartZone)
-
-        Dim sNativeStackTrace As String = String.Empty
-
-        Try
-
-            mbDirty = True
-
-        Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
-            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, True)
-
-        End Try
-
-    End Sub
-
-    Private Sub moColorChart_PaneDeleted(ByVal oColorChart As CColorChart, ByVal nIndex As Integer, ByVal sPane As String, ByVal nChartZone As enuPCDChartZone)
+    Private Sub moColorChart_ChartZoneChanged(ByVal nPaneIndex As Integer, ByVal nOldChartZone As enuPCDChartZone) Handles moColorChart.ChartZoneChanged
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -77,7 +62,22 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_ColorChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal tOldColor As System.Drawing.Color)
+    Private Sub moColorChart_PaneDeleted(ByVal oColorChart As CColorChart, ByVal nIndex As Integer, ByVal sPane As String, ByVal nChartZone As enuPCDChartZone) Handles moColorChart.PaneDeleted
+
+        Dim sNativeStackTrace As String = String.Empty
+
+        Try
+
+            mbDirty = True
+
+        Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, True)
+
+        End Try
+
+    End Sub
+
+    Private Sub moColorChart_ColorChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal tOldColor As System.Drawing.Color) Handles moColorChart.ColorChanged
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -99,7 +99,7 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_RuleAdded(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer)
+    Private Sub moColorChart_RuleAdded(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer) Handles moColorChart.RuleAdded
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -115,7 +115,7 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_RuleChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldRule As String)
+    Private Sub moColorChart_RuleChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldRule As String) Handles moColorChart.RuleChanged
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -131,7 +131,7 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_RuleDeleted(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal tOldColor As System.Drawing.Color, ByVal sOldSymbol As String)
+    Private Sub moColorChart_RuleDeleted(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal tOldColor As System.Drawing.Color, ByVal sOldSymbol As String) Handles moColorChart.RuleDeleted
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -153,7 +153,7 @@ Partial Public Class CChartTemplate
     ''' The rule's old index and its new index are both passed on, so listeners can find the rule at
     ''' either position.
     ''' </summary>
-    Private Sub moColorChart_PriorityChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer)
+    Private Sub moColorChart_PriorityChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer) Handles moColorChart.PriorityChanged
 
         Dim sNativeStackTrace As String = String.Empty
 
@@ -169,7 +169,7 @@ Partial Public Class CChartTemplate
 
     End Sub
 
-    Private Sub moColorChart_SymbolChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldSymbol As String)
+    Private Sub moColorChart_SymbolChanged(ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal sOldSymbol As String) Handles moColorChart.SymbolChanged
 
         Dim sNativeStackTrace As String = String.Empty
 

@@ -104,7 +104,7 @@ Public Class CChartTemplateMgr
             ' after this step.
             Call CreateTemplateObjects(moTemplateTree, False)
 
-            goIDE.UpdateDelegates(enuVBACompileProject.VTChart)
+            goIDE.UpdateDelegates(enuVBACompileProject.enuCompileColorCharts)
 
             goProcess.ProcessMajor = ""
 
@@ -828,7 +828,7 @@ Public Class CChartTemplateMgr
             sError = String.Empty
             Try
 
-                Return enumNotifyPriority.Other
+                Return enumNotifyPriority.enuMedium
 
             Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
                 e = ex

@@ -545,7 +545,7 @@ Public Class CEasySetup
 
             Dim sErrors As String
             ' mdLastModified is the setup file's write time, which is taken in Load.
-            If CIDE.GetInstance.Compile(enuVBACompileProject.enuEasySetup, msName, _
+            If CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileSetups, msName, _
                  False, False, False, False, mdLastModified, sErrors) = False Then
 
                 Dim sMessage As String = "Compile error: " & vbCrLf & sErrors
@@ -597,7 +597,7 @@ Public Class CEasySetup
 
             ' Every script for this setup is deleted first, so rules removed since the last save
             ' leave no stale functions behind.
-            CIDE.DeleteProjectScripts(enuVBACompileProject.enuEasySetup, msName)
+            CIDE.DeleteProjectScripts(enuVBACompileProject.enuCompileSetups, msName)
 
             For Each oColumn As CEasySetupColumn In Columns
                 For Each oRule As CEasySetupColorRule In oColumn.Rules
@@ -629,7 +629,7 @@ Public Class CEasySetup
             If InStr(sScript, "Return", CompareMethod.Text) <> 1 Then
                 sScript = "Return " & sScript
             End If
-            CIDE.SaveScript(enumVBAScriptType.enuEasySetupFormulas,
+            CIDE.SaveScript(enumVBAScriptType.enuSetupFunc,
                       msName, _
                       sFunction, _
                       sScript,

@@ -282,7 +282,7 @@ Public Class CEasySetupColumn
                 Dim nRecRule As Integer
                 Dim bIsCurrent As Boolean = (oRule.Symbol = "Current")
                 If bIsCurrent = False Then
-                    oDPRule = DirectCast(oDP.GetDPEx(oRule.Symbol, oDP.Country, oDP.Exchange, enuSymbolType.INDEX, _
+                    oDPRule = DirectCast(oDP.GetDPEx(oRule.Symbol, oDP.Country, oDP.Exchange, enuSymbolType.enuSymbolTypeIndex, _
                                                         oDP.Periodicity, oDP.Compression), COTDPBase)
                     ' A missing series for another symbol ends the whole search with False, so
                     ' later rules are not tried.
@@ -334,7 +334,7 @@ Public Class CEasySetupColumn
                 ' The script function is created once per rule, at AppPath\VBA plus the setup's
                 ' script directory plus the rule's FunctionName, and then cached on the rule.
                 If oRule.FunctionInstance Is Nothing Then
-                    Dim sBaseDir As String = AppPath & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.EasySetupColorRule, sSetup)
+                    Dim sBaseDir As String = AppPath & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuSetupFunc, sSetup)
                     oRule.FunctionInstance = New CVBAFuncBool(sBaseDir & "\" & oRule.FunctionName)
                 End If
                 FunctionObj = oRule.FunctionInstance

@@ -474,7 +474,7 @@ Public Class CEasySetupManager
             Next
 
             ' Delegates are refreshed once, after every setup has been compiled.
-            goIDE.UpdateDelegates(enuVBACompileProject.MODULE_LEVEL_EXPRESSIONS)
+            goIDE.UpdateDelegates(enuVBACompileProject.enuCompileSetups)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -604,17 +604,17 @@ Public Class CEasySetupManager
 
         Try
             Select Case nPeriodicity
-                Case enuPeriodicity.DayPeriodicity : sCode = "D" & nCompression.ToString
-                Case enuPeriodicity.WeekPeriodicity : sCode = "W" & nCompression.ToString
-                Case enuPeriodicity.MonthPeriodicity : sCode = "M" & nCompression.ToString
-                Case enuPeriodicity.MinutePeriodicity : sCode = nCompression.ToString
-                Case enuPeriodicity.PointFigurePeriodicityObsolete : sCode = "P" & nCompression.ToString
-                Case enuPeriodicity.TickPeriodicity : sCode = "T" & nCompression.ToString
-                Case enuPeriodicity.TickVolumePeriodicity : sCode = "S" & nCompression.ToString
-                Case enuPeriodicity.RangeBarPeriodicity : sCode = "R" & nCompression.ToString
-                Case enuPeriodicity.KillerCandles : sCode = "E" & nCompression.ToString
-                Case enuPeriodicity.RenkoCandles : sCode = "X" & nCompression.ToString
-                Case enuPeriodicity.HeikinAshiCandles : sCode = "H" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodDaily : sCode = "D" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodWeekly : sCode = "W" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodMonthly : sCode = "M" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodMinutes : sCode = nCompression.ToString
+                Case enuPeriodicity.enuPeriodPointAndFigure : sCode = "P" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodTicks : sCode = "T" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodVolume : sCode = "S" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodRange : sCode = "R" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodKagi : sCode = "E" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodRenko : sCode = "X" & nCompression.ToString
+                Case enuPeriodicity.enuPeriodHeikinAshi : sCode = "H" & nCompression.ToString
                 Case Else : Throw New ApplicationException("Tiframe not supported for easy columns.")
             End Select
 
@@ -635,19 +635,19 @@ Public Class CEasySetupManager
 
         Try
             Select Case Char.ToUpper(sCode.Chars(0))
-                Case "D"c : nPeriodicity = enuPeriodicity.DayPeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "W"c : nPeriodicity = enuPeriodicity.WeekPeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "M"c : nPeriodicity = enuPeriodicity.MonthPeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "P"c : nPeriodicity = enuPeriodicity.PointFigurePeriodicityObsolete : nCompression = Short.Parse(sCode.Substring(1))
-                Case "T"c : nPeriodicity = enuPeriodicity.TickPeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "S"c : nPeriodicity = enuPeriodicity.TickVolumePeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "R"c : nPeriodicity = enuPeriodicity.RangeBarPeriodicity : nCompression = Short.Parse(sCode.Substring(1))
-                Case "E"c : nPeriodicity = enuPeriodicity.KillerCandles : nCompression = Short.Parse(sCode.Substring(1))
-                Case "X"c : nPeriodicity = enuPeriodicity.RenkoCandles : nCompression = Short.Parse(sCode.Substring(1))
-                Case "H"c : nPeriodicity = enuPeriodicity.HeikinAshiCandles : nCompression = Short.Parse(sCode.Substring(1))
+                Case "D"c : nPeriodicity = enuPeriodicity.enuPeriodDaily : nCompression = Short.Parse(sCode.Substring(1))
+                Case "W"c : nPeriodicity = enuPeriodicity.enuPeriodWeekly : nCompression = Short.Parse(sCode.Substring(1))
+                Case "M"c : nPeriodicity = enuPeriodicity.enuPeriodMonthly : nCompression = Short.Parse(sCode.Substring(1))
+                Case "P"c : nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure : nCompression = Short.Parse(sCode.Substring(1))
+                Case "T"c : nPeriodicity = enuPeriodicity.enuPeriodTicks : nCompression = Short.Parse(sCode.Substring(1))
+                Case "S"c : nPeriodicity = enuPeriodicity.enuPeriodVolume : nCompression = Short.Parse(sCode.Substring(1))
+                Case "R"c : nPeriodicity = enuPeriodicity.enuPeriodRange : nCompression = Short.Parse(sCode.Substring(1))
+                Case "E"c : nPeriodicity = enuPeriodicity.enuPeriodKagi : nCompression = Short.Parse(sCode.Substring(1))
+                Case "X"c : nPeriodicity = enuPeriodicity.enuPeriodRenko : nCompression = Short.Parse(sCode.Substring(1))
+                Case "H"c : nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi : nCompression = Short.Parse(sCode.Substring(1))
                 Case Else
                     If IsNumeric(sCode) = True Then
-                        nPeriodicity = enuPeriodicity.MinutePeriodicity : nCompression = Short.Parse(sCode)
+                        nPeriodicity = enuPeriodicity.enuPeriodMinutes : nCompression = Short.Parse(sCode)
                     Else
                         Return False
                     End If

@@ -242,11 +242,11 @@ Public Class CMoneyZone
                 mnCompression = goGlobals.goIni.LoadData(S, "Compression", 1)
             Else
                 ' These are the intraday defaults: intraday periodicity with compression 5.
-                mnPeriodicity = goGlobals.goIni.LoadData(S, "Periodicity", enuPeriodicity.ENP_INTRADAY)
+                mnPeriodicity = goGlobals.goIni.LoadData(S, "Periodicity", enuPeriodicity.enuPeriodMinutes)
                 mnCompression = goGlobals.goIni.LoadData(S, "Compression", 5)
             End If
             mfTPOSize = goGlobals.goIni.LoadData(S, "IncrementSize", 1.0F)
-            mnTPOUnit = goGlobals.goIni.LoadData(S, "IncrementUnit", enuMoneyZoneUnit.ENM_TICKS)
+            mnTPOUnit = goGlobals.goIni.LoadData(S, "IncrementUnit", enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement)
 
             ' The default lookbacks are 60, 20 and 5 for EOD, and 5, 3 and 1 otherwise.
             mnLookbackLongTerm = goGlobals.goIni.LoadData(S, "PeriodsLongTerm", _
@@ -256,11 +256,11 @@ Public Class CMoneyZone
             mnLookbackShortTerm = goGlobals.goIni.LoadData(S, "PeriodsShortTerm", _
                                                            TIIf(goDataServer.EOD, 5, 1))
 
-            mnHistoricalLongTerm = goGlobals.goIni.LoadData(S, "HistoricalLong", enuMoneyZoneHistorical.ENM_HISTORICAL)
-            mnHistoricalMediumTerm = goGlobals.goIni.LoadData(S, "HistoricalMedium", enuMoneyZoneHistorical.ENM_HISTORICAL)
+            mnHistoricalLongTerm = goGlobals.goIni.LoadData(S, "HistoricalLong", enuMoneyZoneHistorical.enuHistorical)
+            mnHistoricalMediumTerm = goGlobals.goIni.LoadData(S, "HistoricalMedium", enuMoneyZoneHistorical.enuHistorical)
             ' By default only the short-term plot shows the current period alone; the long and
             ' medium plots use historical.
-            mnHistoricalShortTerm = goGlobals.goIni.LoadData(S, "HistoricalShort", enuMoneyZoneHistorical.ENM_CURRENT)
+            mnHistoricalShortTerm = goGlobals.goIni.LoadData(S, "HistoricalShort", enuMoneyZoneHistorical.enuCurrent)
 
             moColorNormal = goGlobals.goIni.LoadData(SECTION, "ColorNormal", Color.AliceBlue)
             moColorValueArea = goGlobals.goIni.LoadData(SECTION, "ColorValueArea", Color.DarkGreen)
@@ -654,13 +654,13 @@ Public Class CMoneyZone
 
         Try
             Select Case nUnit
-                Case enuMoneyZoneUnit.ENM_TICKS
+                Case enuMoneyZoneUnit.enuMoneyZoneUnitTicksPerIncrement
                     Return "Ticks Per Increment"
-                Case enuMoneyZoneUnit.ENM_POINTS
+                Case enuMoneyZoneUnit.enuMoneyZoneUnitPointsPerIncrement
                     Return "Points Per Increment"
-                Case enuMoneyZoneUnit.ENM_INCREMENTS
+                Case enuMoneyZoneUnit.enuMoneyZoneUnitIncrements
                     Return "Increments"
-                Case enuMoneyZoneUnit.ENM_DOLLARS
+                Case enuMoneyZoneUnit.enuMoneyZoneUnitNone
                     ' Dollars, and any unit not listed, produce an empty label.
                     Return ""
                 Case Else
@@ -956,16 +956,16 @@ Public Class CMoneyZone
         ' There is no Case Else. For an unlisted value the title stays Nothing, and the &= below
         ' leaves only the date-range line, because Nothing & string yields the string.
         Select Case nHistorical
-            Case enuMoneyZoneHistorical.ENM_HISTORICAL
+            Case enuMoneyZoneHistorical.enuHistorical
                 asTitle(nPlotID) = CStr(nLookback) & " Day Money Zone"
-            Case enuMoneyZoneHistorical.ENM_HISTORICAL_AND_CURRENT
+            Case enuMoneyZoneHistorical.enuAll
                 asTitle(nPlotID) = CStr(nLookback) & " Day + Current Money Zone"
-            Case enuMoneyZoneHistorical.ENM_CURRENT
+            Case enuMoneyZoneHistorical.enuCurrent
                 asTitle(nPlotID) = "Current Money Zone"
         End Select
         ' Intraday titles add the time of day to both ends of the range. Other periodicities show
         ' dates only.
-        If oDP.Periodicity = enuPeriodicity.ENP_INTRADAY Then
+        If oDP.Periodicity = enuPeriodicity.enuPeriodMinutes Then
             asTitle(nPlotID) &= vbNewLine & Format(oDP.Date(nRangeStart), "M/d/yyyy h:mm tt") & " - " & Format(oDP.Date(nRangeEnd), "M/d/yyyy h:mm tt")
         Else
             asTitle(nPlotID) &= vbNewLine & Format(oDP.Date(nRangeStart), "M/d/yyyy") & " - " & Format(oDP.Date(nRangeEnd), "M/d/yyyy")

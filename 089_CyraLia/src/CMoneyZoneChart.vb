@@ -307,7 +307,7 @@ Friend Class CMoneyZoneChart
             'Front buffer for Titles
             manTitleBuffer(lBuffers) = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TitleBuffer_" & lBuffers)
             'Bar buffers
-            manBarBuffer(lBuffers) = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderTop, "BarBuffer_" & lBuffers)
+            manBarBuffer(lBuffers) = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderFront, "BarBuffer_" & lBuffers)
         Next
 
 
@@ -478,7 +478,7 @@ Friend Class CMoneyZoneChart
                     ' Allow a 25 pixels margin.
                     If fWidthofText + 25 < matScales(enuChartArea.enuChartAreaPrice0 + k).tDevScale.fWidth Then
                         'Drawing No Historical Data Available
-                        RenderText(enuChartArea.enuChartAreaPrice0 + k, sMessage, 0.5, 0.5, ReverseColor(moColorTitle.ToArgb()), 0 - fWidthofText / 2, 0, enuTextFormat.enuTFTopLeft)
+                        RenderText(enuChartArea.enuChartAreaPrice0 + k, sMessage, 0.5, 0.5, ReverseColor(moColorTitle.ToArgb()), 0 - fWidthofText / 2, 0, enuTextFormat.enuTextFormatLeftTop)
                     End If
                 End If
             Next
@@ -627,7 +627,7 @@ Friend Class CMoneyZoneChart
                     ' Allow a 25 pixels margin.
                     If fWidthofText + 25 < matScales(enuChartArea.enuChartAreaPrice0 + k).tDevScale.fWidth Then
                         'Drawing Not Enough Data Available
-                        RenderText(enuChartArea.enuChartAreaPrice0 + k, sMessage, 0.5, fMinPrice + (fMaxPrice - fMinPrice) / 2, ReverseColor(moColorTitle.ToArgb()), 0 - fWidthofText / 2, 0, enuTextFormat.enuTFTopLeft)
+                        RenderText(enuChartArea.enuChartAreaPrice0 + k, sMessage, 0.5, fMinPrice + (fMaxPrice - fMinPrice) / 2, ReverseColor(moColorTitle.ToArgb()), 0 - fWidthofText / 2, 0, enuTextFormat.enuTextFormatLeftTop)
                     End If
 
                 Else
@@ -862,7 +862,7 @@ Friend Class CMoneyZoneChart
         'If the user changes the font size, the height of font will be changed accordingly.
         nTitleHeight = moPicture.TextHeight(sTitle)
         If bDraw Then
-            RenderText(enuChartArea.enuChartAreaTitle0 + nBuffer, sTitle, 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 3, enuTextFormat.enuTFTopLeft)
+            RenderText(enuChartArea.enuChartAreaTitle0 + nBuffer, sTitle, 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 3, enuTextFormat.enuTextFormatLeftTop)
         End If
         ' This uses the same minimum-plus-margin rule as DrawCountScale, so the title and
         ' count rows are equally tall for equally tall text.
@@ -879,8 +879,8 @@ Friend Class CMoneyZoneChart
         nCountHeight = moPicture.TextHeight("0123456789")
         ' draw the scale 0 in both buffer
         If bDraw Then
-            RenderText(enuChartArea.enuChartAreaCountScale0 + nBuffer, "0", 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 1, enuTextFormat.enuTFTopLeft)
-            RenderText(enuChartArea.enuChartAreaCountScale0 + nBuffer, fMaxTicks.ToString(), 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 1, enuTextFormat.enuTFTopRight)
+            RenderText(enuChartArea.enuChartAreaCountScale0 + nBuffer, "0", 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 1, enuTextFormat.enuTextFormatLeftTop)
+            RenderText(enuChartArea.enuChartAreaCountScale0 + nBuffer, fMaxTicks.ToString(), 0, 1, ReverseColor(moColorTitle.ToArgb()), 0, 1, enuTextFormat.enuTextFormatRightTop)
         End If
         ' The height is at least 14 pixels, plus 5. For example, a text height of 12 gives 19
         ' and a height of 16 gives 21. fMaxTicks only matters when bDraw is True.
@@ -935,7 +935,7 @@ Friend Class CMoneyZoneChart
         nPriceHeight = moPicture.TextHeight("0123456789.,")
 
         'Draw the price scale in a data backbuffer
-        nFormat = enuTextFormat.enuTFTopLeft
+        nFormat = enuTextFormat.enuTextFormatLeftTop
 
         'Draw price scale
         'Get the high value and Draw as the first value
@@ -1397,7 +1397,7 @@ Friend Class CMoneyZoneChart
 
         'Now draw the stuff.
         Select Case nSelect ' depending on the selection draw different kind of chart
-            Case enuChartType.enuCTNone
+            Case enuChartType.enuChartTypeBar
                 DrawBars_Bar(nPlotID, nStartRec, nEndRec, fBarWidth, bAPI, anNumVertices, anNumLines, alTBO, afOpen, afHigh, afLow, afClose)
         End Select
 

@@ -39,13 +39,13 @@ Public Class CPlotTemplateCollectionCore
 
 		Try
 			Select Case nPlotType
-				Case ZenveLor.enuPlotType.ePlotType_Stops
+				Case ZenveLor.enuPlotType.enuPlotTypeStops
 					GetKey = "_DrawStops"
 
-				Case ZenveLor.enuPlotType.ePlotType_Patterns
+				Case ZenveLor.enuPlotType.enuPlotTypePatterns
 					GetKey = "_DrawPatterns"
 
-				Case ZenveLor.enuPlotType.ePlotType_TradePlan
+				Case ZenveLor.enuPlotType.enuPlotTypeTradePlans
 					GetKey = "_DrawTradePlan"
 
 			End Select

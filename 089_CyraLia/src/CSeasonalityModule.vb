@@ -169,7 +169,7 @@ Partial Public Class CSeasonalityModule
         ' Counts parent bars from the later of StartDate and the first record up to dTradeDate.
         lEndRec = oTradePeriod.NumTradeBarsBetween(dEndDate, dTradeDate)
         ' nDPSeasonailtyPrd is set only for hour-of-day; every other period passes Nothing.
-        If nPeriod = enuSeasonalityPeriodicity.enuHourOfDay Then
+        If nPeriod = enuSeasonalityPeriodicity.enuSeasonalityHourOfDay Then
           nDPSeasonailtyPrd = PeriodicitySeasonalityToDP(nPeriod)
         End If
 
@@ -513,7 +513,7 @@ Partial Public Class CSeasonalityModule
     If oDPTP.Intraday Then
       oTradePeriod1Min = CType(oDP, COTDPBase).TradePeriodPC
     Else
-      oTradePeriod1Min = oDP.TradePeriod(enuPeriodicity.enuPeriodDay, 1)
+      oTradePeriod1Min = oDP.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
     End If
 
     ' bIsDay is False only when the data's periodicity value is below the seasonality bar's. In
@@ -958,7 +958,7 @@ Partial Public Class CSeasonalityModule
       Dim sFuncParams As String = String.Empty
       Try
 
-        If Period = enuSeasonalityPeriodicity.enuHourOfDay OrElse Period = enuSeasonalityPeriodicity.enuHourOfWeek Then
+        If Period = enuSeasonalityPeriodicity.enuSeasonalityHourOfDay OrElse Period = enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek Then
           Return mdEndDate
         Else
           Return mdEndDate.Date.AddMinutes(1439)
@@ -978,7 +978,7 @@ Partial Public Class CSeasonalityModule
       Dim sFuncParams As String = String.Empty
       Try
 
-        If Period = enuSeasonalityPeriodicity.enuHourOfDay OrElse Period = enuSeasonalityPeriodicity.enuHourOfWeek Then
+        If Period = enuSeasonalityPeriodicity.enuSeasonalityHourOfDay OrElse Period = enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek Then
           Return mdStartDate
         Else
           Return mdStartDate.Date.AddMinutes(1439)
@@ -1001,7 +1001,7 @@ Partial Public Class CSeasonalityModule
       Try
 
         If mnPeriod = -1 Then
-          Period = IIf(CPeriod.IsIntradayPeriodicity(goGlobals.MainPeriodicity), enuSeasonalityPeriodicity.enuHourOfDay, enuSeasonalityPeriodicity.enuMonthOfYear)
+          Period = IIf(CPeriod.IsIntradayPeriodicity(goGlobals.MainPeriodicity), enuSeasonalityPeriodicity.enuSeasonalityHourOfDay, enuSeasonalityPeriodicity.enuSeasonalityMonthly)
         Else
           Period = mnPeriod
         End If
@@ -1078,7 +1078,7 @@ Partial Public Class CSeasonalityModule
     sSubGroup = ""
 
     If sSymbol.Length = 0 Then
-      oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDay, 1), goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDay, 1), New CDPMgr(), Nothing, Nothing, True)
+      oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1), New CDPMgr(), Nothing, Nothing, True)
       Exit Sub
     End If
 
@@ -1095,7 +1095,7 @@ Partial Public Class CSeasonalityModule
 
     If nDPPeriod Is Nothing Then
       'DataServer could not find a DP appropriate for the seasonality period
-      oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDay, 1), Nothing, New CDPMgr(), Nothing, Nothing, True)
+      oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), Nothing, New CDPMgr(), Nothing, Nothing, True)
       Exit Sub
     End If
     ' Data already loaded for this periodicity is reloaded only on request. Otherwise it is loaded
@@ -1115,7 +1115,7 @@ Partial Public Class CSeasonalityModule
     If oDP IsNot Nothing Then
 
       If oDP.NumRec = 0 Then
-        oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDay, 1), Nothing, New CDPMgr(), Nothing, Nothing, True)
+        oDPSeasonality.Initialize("", "", "", -1, 0.0#, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), Nothing, New CDPMgr(), Nothing, Nothing, True)
         Exit Sub
       End If
 
@@ -1206,10 +1206,10 @@ Partial Public Class CSeasonalityModule
       Return False
     End If
     Select Case nPeriod
-      Case enuSeasonalityPeriodicity.enuWeekOfYear, enuSeasonalityPeriodicity.enuWeekOfQuarter
+      Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear, enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
         Return True
     End Select
-    If (oPeriod.Periodicity = enuPeriodicity.enuPeriodWeek) Then Return False
+    If (oPeriod.Periodicity = enuPeriodicity.enuPeriodWeekly) Then Return False
     Return True
   End Function
 
@@ -1255,7 +1255,7 @@ Partial Public Class CSeasonalityModule
     Dim nKeyIndex As Integer
     nKeyIndex = sKey.IndexOf("_")
     If nKeyIndex > 0 Then
-      If nPeriod = enuSeasonalityPeriodicity.enuQuarterOfYear AndAlso Integer.TryParse(sKey.Substring(0, nKeyIndex), lValue) Then
+      If nPeriod = enuSeasonalityPeriodicity.enuSeasonalityQuarterly AndAlso Integer.TryParse(sKey.Substring(0, nKeyIndex), lValue) Then
         Return "Qtr" & Format(((lValue - 1) / 3) + 1, "0")
 
       End If
@@ -1276,25 +1276,25 @@ Partial Public Class CSeasonalityModule
   Private Shared Function MakeDisplayValue(ByVal nPeriod As enuSeasonalityPeriodicity, ByVal dDate As Date) As String
 
     Select Case nPeriod
-      Case enuSeasonalityPeriodicity.enuQuarterOfYear
+      Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly
         Return dDate.Year.ToString
-      Case enuSeasonalityPeriodicity.enuMonthOfYear
+      Case enuSeasonalityPeriodicity.enuSeasonalityMonthly
 
         Return dDate.Year.ToString
 
-      Case enuSeasonalityPeriodicity.enuWeekOfYear
+      Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
         Return dDate.Year.ToString
-      Case enuSeasonalityPeriodicity.enuWeekOfQuarter
+      Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
         Return dDate.ToShortDateString
 
-      Case enuSeasonalityPeriodicity.enuDayOfWeek
+      Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek
         Return dDate.ToShortDateString
 
-      Case enuSeasonalityPeriodicity.enuDayOfMonth
+      Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
         Return Format(dDate, "MMM yyyy")
-      Case enuSeasonalityPeriodicity.enuHourOfWeek
+      Case enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
         Return dDate.ToShortDateString
-      Case enuSeasonalityPeriodicity.enuHourOfDay
+      Case enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
         Return dDate.ToShortDateString
 
       Case Else
@@ -1399,7 +1399,7 @@ Partial Public Class CSeasonalityModule
     Dim lValue As Integer
     Try
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly
           dTemp = Now
           ' Only the quarter's first month matters; the current year just makes a valid Date. A
           ' May date gives 1 + (4 \ 3) × 3 = 4, key "04_Apr".
@@ -1407,31 +1407,31 @@ Partial Public Class CSeasonalityModule
           'Translate first month of quarter
           Return Format(dDate.Month, "00") & "_" & Format(dDate, "MMM")
 
-        Case enuSeasonalityPeriodicity.enuMonthOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityMonthly
           'Translate month 
           Return Format(dDate.Month, "00") & "_" & Format(dDate, "MMM")
 
-        Case enuSeasonalityPeriodicity.enuWeekOfQuarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
           dTemp = New Date(dDate.Year, 1 + ((dDate.Month - 1) \ 3) * 3, 1)
           'Returns the first week within the quarter.
           lValue = NumWeeksBetweenDates(dTemp, dDate)
           Return Format(lValue, "00")
 
-        Case enuSeasonalityPeriodicity.enuWeekOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
           dTemp = New Date(dDate.Year, 1, 1)
           lValue = NumWeeksBetweenDates(dTemp, dDate)
           Return Format(lValue, "00")
 
-        Case enuSeasonalityPeriodicity.enuDayOfWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek
           Return CStr(dDate.DayOfWeek) & "_" & Format(dDate, "ddd")
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
           dDateTemp = dDate.Date
           dTemp = New Date(dDate.Year, dDate.Month, 1)
           ' Counts from 1 for the first day of the month, so the 15th gives "15".
           Return Format(dDateTemp.Subtract(dTemp).TotalDays + 1, "00")
 
-        Case enuSeasonalityPeriodicity.enuHourOfWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
           dDateTemp = dDate.Date
           While dDateTemp.DayOfWeek <> DayOfWeek.Sunday
             dDateTemp = dDateTemp.AddDays(-1)
@@ -1441,7 +1441,7 @@ Partial Public Class CSeasonalityModule
           ' Sunday date, the count starts from that same midnight.
           Return Format(oTP.NumTradeBarsBetween(dDateTemp, dDate), "000")
 
-        Case enuSeasonalityPeriodicity.enuHourOfDay
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
           ' The bar time is snapped by oTP first, so all dates in one bar share a key.
           dDate = oTP.MakeTradeDate(dDate)
           Return Format(dDate, "HHmm")
@@ -1502,25 +1502,25 @@ Partial Public Class CSeasonalityModule
     Try
 
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly
 
           'If quarter of year, then it add 3 months to the date.
           Return dDate.AddMonths(3)
 
-        Case enuSeasonalityPeriodicity.enuMonthOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityMonthly
           'If Month of Year(Monthly) it adds a month to the date.
           Return dDate.AddMonths(1)
 
-        Case enuSeasonalityPeriodicity.enuWeekOfYear, enuSeasonalityPeriodicity.enuWeekOfQuarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear, enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
           Return dDate.AddDays(1)
 
-        Case enuSeasonalityPeriodicity.enuDayOfWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek
           Return oTP.NextTradeDate(dDate)
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
           Return dDate.AddDays(1)
 
-        Case enuSeasonalityPeriodicity.enuHourOfWeek, enuSeasonalityPeriodicity.enuHourOfDay
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
 
           Return oTP.NextTradeDate(dDate)
 
@@ -1712,14 +1712,14 @@ Partial Public Class CSeasonalityModule
 
       oDataRef = goDataServer.KeepGetReference(sSymbol, sCountry, sExchange, nSymbolType)
 
-      If Not oDataRef.DataLoadDonePC(enuPeriodicity.enuPeriodDay, 1) Then
+      If Not oDataRef.DataLoadDonePC(enuPeriodicity.enuPeriodDaily, 1) Then
         oSymbol = New CSymbol
         oSymbol.INSSymbol_Initialize(sSymbol, sCountry, sExchange, nSymbolType, "CSeasonalityModule.GetDPRef")
         oDataRef.LoadData(oSymbol.PathName, oSymbol.PathIndex)
         oSymbol.Dispose()
       End If
 
-      oDPRef = oDataRef.DPObject(enuPeriodicity.enuPeriodDay, 1)
+      oDPRef = oDataRef.DPObject(enuPeriodicity.enuPeriodDaily, 1)
       goProcess.ProcessMajor = ""
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sFuncParams)
@@ -2172,7 +2172,7 @@ Partial Public Class CSeasonalityModule
         End If
       End If
     Else
-      oTP = goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDay, 1)
+      oTP = goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1)
       lDefaultBarsToLoad = oTP.NumTradeBarsBetween(mdStartDate, Now) + 250
 
       'Gets the possible value of limit bars to load.
@@ -2182,7 +2182,7 @@ Partial Public Class CSeasonalityModule
 
         ' Yes raises the daily load limit to the rounded count.
         If MsgBoxResult.Yes = MsgBox(TL("The number of bars loaded is not enough for the specified seasonality analysis period. \nWould you like to increase the number of bars loaded to %1 in order to match the seasonality analysis period?.", Format(lDefaultBarsToLoad, "")), MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, TL("Not enough data")) Then
-          goProfile.SetDataLoadLimit(lDefaultBarsToLoad, enuPeriodicity.enuPeriodDay, 1)
+          goProfile.SetDataLoadLimit(lDefaultBarsToLoad, enuPeriodicity.enuPeriodDaily, 1)
           Return True
         End If
       End If
@@ -2205,25 +2205,25 @@ Partial Public Class CSeasonalityModule
     Try
 
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuHourOfWeek, enuSeasonalityPeriodicity.enuHourOfDay
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
 
-          Return New CPeriod(enuPeriodicity.enuPeriodMinute, 60)
+          Return New CPeriod(enuPeriodicity.enuPeriodMinutes, 60)
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth, enuSeasonalityPeriodicity.enuDayOfWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth, enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek
 
-          Return New CPeriod(enuPeriodicity.enuPeriodDay, 1)
+          Return New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
 
-        Case enuSeasonalityPeriodicity.enuWeekOfYear, enuSeasonalityPeriodicity.enuWeekOfQuarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear, enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
 
-          Return New CPeriod(enuPeriodicity.enuPeriodWeek, 1)
+          Return New CPeriod(enuPeriodicity.enuPeriodWeekly, 1)
 
-        Case enuSeasonalityPeriodicity.enuMonthOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityMonthly
 
-          Return New CPeriod(enuPeriodicity.enuPeriodMonth, 1)
+          Return New CPeriod(enuPeriodicity.enuPeriodMonthly, 1)
 
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly
 
-          Return New CPeriod(enuPeriodicity.enuPeriodQuarter, 1)
+          Return New CPeriod(enuPeriodicity.enuPeriodQuarterly, 1)
 
         Case Else
           Throw New ApplicationException("Invalid seasonality period: " & nPeriod)
@@ -2245,20 +2245,20 @@ Partial Public Class CSeasonalityModule
     Try
 
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuHourOfDay
-          Return enuPeriodicity.enuPeriodDay
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
+          Return enuPeriodicity.enuPeriodDaily
 
-        Case enuSeasonalityPeriodicity.enuDayOfWeek, enuSeasonalityPeriodicity.enuHourOfWeek
-          Return enuPeriodicity.enuPeriodWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
+          Return enuPeriodicity.enuPeriodWeekly
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth
-          Return enuPeriodicity.enuPeriodMonth
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
+          Return enuPeriodicity.enuPeriodMonthly
 
-        Case enuSeasonalityPeriodicity.enuWeekOfQuarter
-          Return enuPeriodicity.enuPeriodQuarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
+          Return enuPeriodicity.enuPeriodQuarterly
 
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear, enuSeasonalityPeriodicity.enuMonthOfYear, enuSeasonalityPeriodicity.enuWeekOfYear
-          Return enuPeriodicity.enuPeriodYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly, enuSeasonalityPeriodicity.enuSeasonalityMonthly, enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
+          Return enuPeriodicity.enuPeriodYearly
 
         Case Else
           Throw New ApplicationException("Invalid seasonality period: " & nPeriod)
@@ -2273,20 +2273,20 @@ Partial Public Class CSeasonalityModule
     Try
 
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuHourOfDay
-          Return enuSeasonalityFloatingPeriod.Day
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
+          Return enuSeasonalityFloatingPeriod.enuDaily
 
-        Case enuSeasonalityPeriodicity.enuDayOfWeek, enuSeasonalityPeriodicity.enuHourOfWeek
-          Return enuSeasonalityFloatingPeriod.Week
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
+          Return enuSeasonalityFloatingPeriod.enuWeekly
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth
-          Return enuSeasonalityFloatingPeriod.Month
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
+          Return enuSeasonalityFloatingPeriod.enuMonthly
 
-        Case enuSeasonalityPeriodicity.enuWeekOfQuarter
-          Return enuSeasonalityFloatingPeriod.Quarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
+          Return enuSeasonalityFloatingPeriod.enuQuarterly
 
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear, enuSeasonalityPeriodicity.enuMonthOfYear, enuSeasonalityPeriodicity.enuWeekOfYear
-          Return enuSeasonalityFloatingPeriod.Year
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly, enuSeasonalityPeriodicity.enuSeasonalityMonthly, enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
+          Return enuSeasonalityFloatingPeriod.enuYearly
 
         Case Else
           Throw New ApplicationException("Invalid seasonality period: " & nPeriod)
@@ -2302,19 +2302,19 @@ Partial Public Class CSeasonalityModule
     Try
 
       Select Case nPeriod
-        Case enuSeasonalityPeriodicity.enuHourOfDay
+        Case enuSeasonalityPeriodicity.enuSeasonalityHourOfDay
           Return "Day"
 
-        Case enuSeasonalityPeriodicity.enuDayOfWeek, enuSeasonalityPeriodicity.enuHourOfWeek
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek
           Return "Week"
 
-        Case enuSeasonalityPeriodicity.enuDayOfMonth
+        Case enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth
           Return "Month"
 
-        Case enuSeasonalityPeriodicity.enuWeekOfQuarter
+        Case enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter
           Return "Quarter"
 
-        Case enuSeasonalityPeriodicity.enuQuarterOfYear, enuSeasonalityPeriodicity.enuMonthOfYear, enuSeasonalityPeriodicity.enuWeekOfYear
+        Case enuSeasonalityPeriodicity.enuSeasonalityQuarterly, enuSeasonalityPeriodicity.enuSeasonalityMonthly, enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear
           Return "Year"
 
         Case Else

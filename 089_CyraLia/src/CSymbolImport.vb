@@ -43,7 +43,7 @@ Public Class CSymbolImport
             sFilter = "OmniTrader Profiles (*.otp;*.mdb)|*.otp;*.mdb|VelmeVik Maps (*.vtp)|*.vtp"
             ' The types 0 to entCSV add their filters after the two profile entries, in enum
             ' order.
-            For nImportType = 0 To enuImportType.entCSV
+            For nImportType = 0 To enuImportType.enuImportTypeText
                 sFilter = sFilter & "|" & FileFilterInfo(nImportType)
             Next
             dlg.Filter = sFilter
@@ -74,7 +74,7 @@ Public Class CSymbolImport
             ' get read as a user symbol map.
             If IsDalrizaFileExt(sFile) Then
                 If goOTProcessCallback.ValidProfileToImport(sFile, False) Then
-                    goOTProcessCallback.ImportSymbols(sFile, enuScanList.entFocus, "")
+                    goOTProcessCallback.ImportSymbols(sFile, enuScanList.enuScanListFocusList, "")
                     Exit Sub
                 End If
             End If
@@ -225,11 +225,11 @@ Public Class CSymbolImport
         Try
 
             Select Case nImportType
-                Case enuImportType.entXLS
+                Case enuImportType.enuImportTypeExcel
                     GetSymbols = GetMDBExcelSymbols(sFile, sTable, sField, colBadSymbols)
-                Case enuImportType.entMDB
+                Case enuImportType.enuImportTypeMDB
                     GetSymbols = GetMDBExcelSymbols(sFile, sTable, sField, colBadSymbols)
-                Case enuImportType.entCSV
+                Case enuImportType.enuImportTypeText
                     GetSymbols = GetTextSymbols(sFile, colBadSymbols)
             End Select
 
@@ -255,11 +255,11 @@ Public Class CSymbolImport
             ' in case of VB60.
 
             Select Case nImportType
-                Case enuImportType.entXLS
+                Case enuImportType.enuImportTypeExcel
                     t_Sym = GetMDBExcelSymbols(sFile, sTable, sField, colBadSymbols)
-                Case enuImportType.entMDB
+                Case enuImportType.enuImportTypeMDB
                     t_Sym = GetMDBExcelSymbols(sFile, sTable, sField, colBadSymbols)
-                Case enuImportType.entCSV
+                Case enuImportType.enuImportTypeText
                     t_Sym = GetTextSymbols(sFile, colBadSymbols)
             End Select
 
@@ -291,14 +291,14 @@ Public Class CSymbolImport
 
 
             'Open connection to text file/database.
-            If nImportType < 0 Or nImportType >= enuImportType.entNumImportTypes Then
+            If nImportType < 0 Or nImportType >= enuImportType.NUMBER_IMPORT_TYPES Then
                 ' Out-of-range types are raised here and end up in the outer handler, which logs
                 ' them, so the function returns False.
                 Err.Raise(-1, "CSymbolImport", "Import Index is out of bounds.")
             End If
 
             Select Case nImportType
-                Case enuImportType.entXLS
+                Case enuImportType.enuImportTypeExcel
 
                     Try
                         mcnnConnection = New ADODB.Connection
@@ -316,7 +316,7 @@ Public Class CSymbolImport
 
                     End Try
 
-                Case enuImportType.entMDB
+                Case enuImportType.enuImportTypeMDB
                     mcnnConnection = New ADODB.Connection
                     With mcnnConnection
                         .Provider = "Microsoft.Jet.OLEDB.4.0"
@@ -363,13 +363,13 @@ Public Class CSymbolImport
 
         Select Case nImportType
 
-            Case enuImportType.entXLS
+            Case enuImportType.enuImportTypeExcel
                 Return GetExcelTables()
 
-            Case enuImportType.entMDB
+            Case enuImportType.enuImportTypeMDB
                 Return GetMDBTables
 
-            Case enuImportType.entCSV
+            Case enuImportType.enuImportTypeText
                 ' Text files have no tables, so callers get Nothing here.
                 Return Nothing
 
@@ -402,13 +402,13 @@ Public Class CSymbolImport
     ' * Purpose: Flag used to determine that the current file is an XLS(True)
     ' ******************************************************************************
     Friend Function IsWorksheet(ByVal nImportType As enuImportType) As Boolean
-        IsWorksheet = (nImportType = enuImportType.entXLS)
+        IsWorksheet = (nImportType = enuImportType.enuImportTypeExcel)
     End Function
 
     ' * Purpose: Flag that the table has fields.
     ' *****************************************************************************
     Friend Function HasFields(ByVal nImportType As enuImportType) As Boolean
-        HasFields = (nImportType <> enuImportType.entCSV)
+        HasFields = (nImportType <> enuImportType.enuImportTypeText)
     End Function
 
     ' * Purpose: Reads the symbols of the chosen table and field on MDB/XLS.

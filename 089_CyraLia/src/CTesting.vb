@@ -146,7 +146,7 @@ Public Class CTesting
             'lines - or just many indicators). Now, we set the color scheme to None so that 
             'the chart options is filled in only with the default colors based on our selection
             'in the color scheme combo.
-            oFrm.cmbColorScheme.Text = oFrm.enuChartColorSchemeToString(enuChartColorScheme.None)
+            oFrm.cmbColorScheme.Text = oFrm.enuChartColorSchemeToString(enuChartColorScheme.enuChartColorSchemeNormal)
             For lID = 0 To nNumControls - 1
                 oControl = Me.GetControl(oFrm.Controls, asChartControls(lID))
                 If TypeOf oControl Is Label Then
@@ -166,18 +166,18 @@ Public Class CTesting
                 If InStr(asChartControls(lID), "tabStatistics", CompareMethod.Text) > 0 And TypeOf oControl Is ComboBox Then
                     ' Only the first statistics combo runs through all its items. bVELVOTRO then
                     ' limits each later one to 3 rounds.
-                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), New String() {}, False, CInt(IIf(bVELVOTRO, 3, CType(oControl, ComboBox).Items.Count)), AddressOf SetValueFuncComboBoxRTStats, AddressOf CompareValueFuncComboBoxRTSTats, enuPlotType.enuNone, oFrm, oControl)
+                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), New String() {}, False, CInt(IIf(bVELVOTRO, 3, CType(oControl, ComboBox).Items.Count)), AddressOf SetValueFuncComboBoxRTStats, AddressOf CompareValueFuncComboBoxRTSTats, enuPlotType.enuPlotTypeNone, oFrm, oControl)
                     bVELVOTRO = True
                 ElseIf TypeOf oControl Is ComboBox Then
-                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, CType(oControl, ComboBox).Items.Count, AddressOf SetValueFuncComboBox, AddressOf CompareValueFuncComboBox, enuPlotType.enuNone, oFrm, oControl)
+                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, CType(oControl, ComboBox).Items.Count, AddressOf SetValueFuncComboBox, AddressOf CompareValueFuncComboBox, enuPlotType.enuPlotTypeNone, oFrm, oControl)
                 ElseIf TypeOf oControl Is CheckBox Then
                     ' Two rounds: checked, then unchecked.
-                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, 2, AddressOf SetValueFuncCheckBox, AddressOf CompareValueFuncCheckBox, enuPlotType.enuNone, oFrm, oControl)
+                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, 2, AddressOf SetValueFuncCheckBox, AddressOf CompareValueFuncCheckBox, enuPlotType.enuPlotTypeNone, oFrm, oControl)
                 ElseIf TypeOf oControl Is Label Then
                     If InStr(CType(oControl, Label).Name, "Color", CompareMethod.Text) > 0 _
                     AndAlso InStr(CType(oControl, Label).Name, "lblColorScheme", CompareMethod.Text) = 0 Then
                         ' Three rounds set &HFF000000, &HFF010100 and &HFF020200.
-                        Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, 3, AddressOf SetValueFuncColorLabel, AddressOf CompareValueFuncColorLabel, enuPlotType.enuNone, oFrm, oControl)
+                        Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, False, 3, AddressOf SetValueFuncColorLabel, AddressOf CompareValueFuncColorLabel, enuPlotType.enuPlotTypeNone, oFrm, oControl)
                     End If
                 ElseIf ((TypeOf oControl Is TabPage) _
                      OrElse (TypeOf oControl Is GroupBox)) Then
@@ -185,10 +185,10 @@ Public Class CTesting
                     ' The For bound was fixed when this loop started, so reusing nNumControls as
                     ' the grid's row count does not change how many controls are walked.
                     nNumControls = CType(oFrm.tdbIndicators.DataSource, DataTable).Rows.Count
-                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, True, nNumControls, AddressOf SetValueFuncGrid, AddressOf CompareValueFuncGrid, enuPlotType.enuTimeSeriesIndicator, oFrm, oControl)
+                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, True, nNumControls, AddressOf SetValueFuncGrid, AddressOf CompareValueFuncGrid, enuPlotType.enuPlotTypeIndicator, oFrm, oControl)
                 ElseIf TypeOf oControl Is C1.Win.C1TrueDBGrid.C1TrueDBGrid AndAlso oControl Is oFrm.tdbSystems Then
                     nNumControls = CType(oFrm.tdbSystems.DataSource, DataTable).Rows.Count
-                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, True, nNumControls, AddressOf SetValueFuncGrid, AddressOf CompareValueFuncGrid, enuPlotType.enuRulesListIndicator, oFrm, oControl)
+                    Call TestChartOptionsControl(bErrorOnFailure, lNumTests, lNumFailed, sTemplate, asChartControls(lID), asIgnoreList, True, nNumControls, AddressOf SetValueFuncGrid, AddressOf CompareValueFuncGrid, enuPlotType.enuPlotTypeFilter, oFrm, oControl)
                 Else
                     Call Log("TestChartOptions control '" & asChartControls(lID) & "' not tested.")
                 End If
@@ -536,7 +536,7 @@ Public Class CTesting
 
     Private Sub SetValueFuncColorLabel(ByVal nIndex As Integer, ByVal oControl As Control, ByVal oFrm As Form, ByVal nType As enuPlotType)
         With CType(oFrm, frmChartOptions)
-            .cmbColorScheme.Text = .enuChartColorSchemeToString(enuChartColorScheme.None)
+            .cmbColorScheme.Text = .enuChartColorSchemeToString(enuChartColorScheme.enuChartColorSchemeNormal)
             ' Same formula as CompareValueFuncColorLabel. The scheme is set to None first, so
             ' UpdateColorsTab keeps this manual colour.
             CType(oControl, Label).BackColor = Color.FromArgb(&HFF000000 + (nIndex * 256) + ((nIndex * 256) * 256))
@@ -558,9 +558,9 @@ Public Class CTesting
         Dim lRow As Integer
 
         Select Case nType
-            Case enuPlotType.enuTimeSeriesIndicator
+            Case enuPlotType.enuPlotTypeIndicator
                 sType = "Indicator"
-            Case enuPlotType.enuRulesListIndicator
+            Case enuPlotType.enuPlotTypeFilter
                 sType = "System"
             Case Else
                 Exit Sub
@@ -594,9 +594,9 @@ Public Class CTesting
 
         ' Case Else already left the method at the top, so one of these two always runs.
         Select Case nType
-            Case enuPlotType.enuTimeSeriesIndicator
+            Case enuPlotType.enuPlotTypeIndicator
                 CType(oFrm, frmChartOptions).UpdateIndicatorsTab()
-            Case enuPlotType.enuRulesListIndicator
+            Case enuPlotType.enuPlotTypeFilter
                 CType(oFrm, frmChartOptions).UpdateSystemsTab()
         End Select
 
@@ -611,9 +611,9 @@ Public Class CTesting
         Dim lRow As Integer
 
         Select Case nType
-            Case enuPlotType.enuTimeSeriesIndicator
+            Case enuPlotType.enuPlotTypeIndicator
                 sType = "Indicator"
-            Case enuPlotType.enuRulesListIndicator
+            Case enuPlotType.enuPlotTypeFilter
                 sType = "System"
             Case Else
                 Exit Function
@@ -768,7 +768,7 @@ Public Class CTesting
                 ' Extensive test
                 For lStartDataset = 0 To 500 Step lStep
 
-                    oTestOT.CreateDataSet(lID, oDP, lStartDataset, enuPeriodicity.OHLC, 1, True)
+                    oTestOT.CreateDataSet(lID, oDP, lStartDataset, enuPeriodicity.enuPeriodDaily, 1, True)
 
                     'Transform should return the correct result!
                     bStatus = oMeasure.Transform(oDP, oIndiLib, oDP.NumRec - 1, True, Now, fMinValue, fMaxValue) _
@@ -819,7 +819,7 @@ Public Class CTesting
 
                 lNumTests = lNumTests + 1
                 'dataset creation and plotting
-                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.OHLC, 1, True)
+                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
                 ' Results are thrown away here; only an exception would end the test.
                 For lStartDataset = 0 To oDP.NumRec - 1
                     oMeasure.Transform(oDP, oIndiLib, lStartDataset, True, Now, fMinValue, fMaxValue)
@@ -829,7 +829,7 @@ Public Class CTesting
                 lNumTests = lNumTests + 1
                 'create the dataset by starting a new system measurement. At this point it's also
                 'enough (and necessary) to add local maxima
-                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.OHLC, 1, True)
+                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
                 'Now call plot, which fills oSystemPlot
                 For lStartDataset = 0 To oDP.NumRec - 1
                     oDPCopy = CType(oDP.Copy(lStartDataset), CNSDPBase)

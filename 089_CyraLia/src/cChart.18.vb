@@ -189,31 +189,31 @@ Partial Public Class CChart
 	''' </summary>
 	Private Function DrawSigType(ByVal lSig As Integer) As enuSignals
 		'This function returns the signal type to be drawn from a number containing flags to describe a signal
-		Dim lSigType As enuSignals = enuSignals.ePicNoDisp
+		Dim lSigType As enuSignals = enuSignals.enuSignalsNone
 
 		If lSig = 0 Then Exit Function
 
 		' Look for a long signal
 		If (lSig And 1) <> 0 Then
 
-			lSigType = enuSignals.ePicLong
+			lSigType = enuSignals.enuSignalsLong
 
 			' Look for a short signal
 		ElseIf (lSig And 2) <> 0 Then
 
-			lSigType = enuSignals.ePicShort
+			lSigType = enuSignals.enuSignalsShort
 
 		ElseIf (lSig And 512) <> 0 Then
 
-			lSigType = enuSignals.ePicLongAsterisk
+			lSigType = enuSignals.enuSignalsReinforcingLong
 
 		ElseIf (lSig And 1024) <> 0 Then
 
-			lSigType = enuSignals.ePicShortAsterisk
+			lSigType = enuSignals.enuSignalsReinforcingShort
 
 		ElseIf ((lSig And 496) <> 0) And ((lSig And 496) <> 496) Then
 
-			lSigType = enuSignals.ePicExit
+			lSigType = enuSignals.enuSignalsExit
 
 		End If
 
@@ -243,8 +243,8 @@ Partial Public Class CChart
 			mlSHORTCOLOR = goWorld.ShortSignalColor
 		End If
 
-		If nDrawSig = enuSignals.ePicLong Or nDrawSig = enuSignals.ePicLongAsterisk Then
-			If nDrawSig = enuSignals.ePicLong Then
+		If nDrawSig = enuSignals.enuSignalsLong Or nDrawSig = enuSignals.enuSignalsReinforcingLong Then
+			If nDrawSig = enuSignals.enuSignalsLong Then
 				moPicture.Triangle(fX2, fY2, fX2 + fX1 / 2, fY2 + fY_Renamed, fX2 + fX1, fY2, mlLONGCOLOR, mlLONGCOLOR)
 				If moPicture.API = False Then
 					'The above command draws one line pattern then one area pattern
@@ -266,8 +266,8 @@ Partial Public Class CChart
 					lNumVertices = 0
 				End If
 			End If
-		ElseIf nDrawSig = enuSignals.ePicShort Or nDrawSig = enuSignals.ePicShortAsterisk Then
-			If nDrawSig = enuSignals.ePicShort Then
+		ElseIf nDrawSig = enuSignals.enuSignalsShort Or nDrawSig = enuSignals.enuSignalsReinforcingShort Then
+			If nDrawSig = enuSignals.enuSignalsShort Then
 				moPicture.Triangle(fX2, fY2 + fY_Renamed, fX2 + fX1 / 2, fY2, fX2 + fX1, fY2 + fY_Renamed, mlSHORTCOLOR, mlSHORTCOLOR)
 				If moPicture.API = False Then
 					lNumLines = 3
@@ -286,7 +286,7 @@ Partial Public Class CChart
 					lNumVertices = 0
 				End If
 			End If
-		ElseIf (nDrawSig = enuSignals.ePicExit) Then
+		ElseIf (nDrawSig = enuSignals.enuSignalsExit) Then
 			' The exit mark is a diagonal inset a quarter of the box on every side.
 			moPicture.Line(38, fX2 + fX1 / 4, fY2 + fY_Renamed / 4, fX2 + fX1 - fX1 / 4, fY2 + fY_Renamed - fY_Renamed / 4, mlEXITCOLOR)
 			If moPicture.API = False Then
@@ -380,7 +380,7 @@ Partial Public Class CChart
 		fMax = Max(lTBOLeftDate, lTBORightDate, lNumRec, afHigh)
 
 		'adjust the template scale to a percent of the price range if targeting is on.
-		If moTemplate.TargetMode <> enuTargetMode.eNoTarget Then
+		If moTemplate.TargetMode <> enuTargetMode.enuNone Then
 			fSlack = Math.Abs(fMax - fMin)
 			' The projection is a percent of the range on each side: range 10 at 20% widens both
 			' ends by 2.
@@ -485,7 +485,7 @@ SkipTradeScope:
 			sNoDataMsg = (TL("No Equity Curves Available"))
 		ElseIf goGlobals.Mode = enuMode.ePerformanceCurveMode Then
 			sNoDataMsg = (TL("No Strategy Performance Curves Available"))
-		ElseIf moDP IsNot Nothing AndAlso moDP.SymbolType = enuSymbolType.eGroup AndAlso moDP.Period.Periodicity = enuPeriodicity.ePeriodDatePlaceholder Then
+		ElseIf moDP IsNot Nothing AndAlso moDP.SymbolType = enuSymbolType.enuSymbolTypeGroup AndAlso moDP.Period.Periodicity = enuPeriodicity.enuPeriodAll Then
 			sNoDataMsg = (TL("Tick Charts Not Suported For Groups"))
 		Else
 			sNoDataMsg = (TL("No Historical Data Available"))
@@ -496,7 +496,7 @@ SkipTradeScope:
 		' The message is drawn only if it fits with 25 units to spare, and it is centred by
 		' shifting half its width.
 		If fTextWidth + 25 < matScales(1).tDevScale.fWidth Then
-			RenderText(enuChartArea.enuChartAreaPrice, sNoDataMsg, 0.5#, 0.5#, mlColorTitle, -fTextWidth / 2, 0, enuTextFormat.eTextAlignVerticalCenter)
+			RenderText(enuChartArea.enuChartAreaPrice, sNoDataMsg, 0.5#, 0.5#, mlColorTitle, -fTextWidth / 2, 0, enuTextFormat.enuTextFormatVCenter)
 		End If
 
 SkipDraw:
@@ -549,7 +549,7 @@ DrawNullBuffers:
 		' The left edge is the right edge plus 1, minus the visible count plus the scale
 		' adjustment. Right 500 with 100 bars gives left 401, which is 100 bars inclusive.
 		lTBOLeftDate = CInt(CSng(lTBORightDate + 1 - (mlNumRec + mfAdjustDateScale) - TIIf(mfAdjustDateOffsetLabmode < 0, mfAdjustDateOffsetLabmode, 0)))
-		If goGlobals.Mode <> enuMode.ePracticeMode And goGlobals.Mode <> enuMode.eLabMode Then
+		If goGlobals.Mode <> enuMode.SIMULATION_MODE And goGlobals.Mode <> enuMode.LAB_MODE Then
 			' bSDC is true when the last record lies at or left of the visible right edge.
 			bSDC = moDP.TBO(moDP.NumRec - 1) <= lTBORightDate
 		Else
@@ -584,7 +584,7 @@ DrawNullBuffers:
 			' It uses OT_Now at lab start, the bar's close date for older bars, and the newest
 			' base record for the last bar.
 			If moDP.Period.TimeBased = False Then
-				If moDP.Period.Periodicity <> enuPeriodicity.ePeriodDatePlaceholder AndAlso moDP.Period.BasePeriodicity <> enuPeriodicity.ePeriodDatePlaceholder Then
+				If moDP.Period.Periodicity <> enuPeriodicity.enuPeriodAll AndAlso moDP.Period.BasePeriodicity <> enuPeriodicity.enuPeriodAll Then
 					oMFDP = moRTData.DPObject(moDP.Period.BasePeriodicity, moDP.Period.BaseCompression)
 					If Not oMFDP Is Nothing Then
 						If oMFDP.NumRec > 0 Then
@@ -635,7 +635,7 @@ DrawNullBuffers:
 
 				' Line charts include one extra bar on the left, so the segment into the first
 				' visible point is inside the scale.
-				CalculateChartScale(lNumRec, afHigh, afLow, afClose, afVolume, lTBOLeftDate - TIIf(mnChartType = enuChartType.eLine, 1, 0), lTBORightDate, fMin, fMax, fMaxVolume)
+				CalculateChartScale(lNumRec, afHigh, afLow, afClose, afVolume, lTBOLeftDate - TIIf(mnChartType = enuChartType.enuChartTypeLine, 1, 0), lTBORightDate, fMin, fMax, fMaxVolume)
 
 				''''''
 				' If the chart is not built based on time the calculate backedge
@@ -723,8 +723,8 @@ DrawNullBuffers:
 		DrawEarnings(0, lNumRec - 1)
 		DrawGraphs()
 		'default need to clear line style when done drawing a signal
-		mnLineStyle = enuLineStyle.elsSolid
-		moPicture.LineStyle = enuLineStyle.elsSolid
+		mnLineStyle = enuLineStyle.enuLineStyleSolid
+		moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
 		mbCrosshairsPrevVisible = False
 
 		If moPicture.API = False Then DrawDataValuesWindow(lNumRec, afOpen, afHigh, afLow, afClose, afVolume, adDate, bBorderCopied, bPriceChanged)

@@ -62,7 +62,7 @@ Public Class frmAddIndicatorColumn
                 ptParamTypes(n) = osos.ParameterType(n)
                 ' Each index fills either sParamStr or snParamValues. The other array keeps its
                 ' default at that index, so all four arrays stay aligned by index.
-                If ptParamTypes(n) = ZenveLor.enuParamType.ParamString Then
+                If ptParamTypes(n) = ZenveLor.enuParamType.enuParamTypeString Then
                     sParamStr(n) = CStr(osos.ParameterValueString(n))
                 Else
                     snParamValues(n) = CSng(osos.ParameterValue(n))

@@ -208,10 +208,10 @@ Public Class frmCommodity
             tCommodity.sQuotedIn = txtQuotedIn.Text
             tCommodity.sTradingMonths = txtMonth.Text
             ' The symbol type records which branch filled the structure.
-            tCommodity.tSymbol.nType = enuSymbolType.kComSymbolType
+            tCommodity.tSymbol.nType = enuSymbolType.enuSymbolTypeCommodity
             tCommodity.tSymbol.sGroup = txtGroup_Spread.Text
         Else
-            tCommodity.tSymbol.nType = enuSymbolType.ksForexSymbolType
+            tCommodity.tSymbol.nType = enuSymbolType.enuSymbolTypeForex
             ' Spread is a whole number, parsed with Int32 exactly as ValidateData checks it.
             tCommodity.nSpread = System.Int32.Parse(txtGroup_Spread.Text)
             tCommodity.dPip = System.Double.Parse(txtPip.Text)

@@ -317,9 +317,9 @@ Public Class frmDataSettings
             Case 0
                 GetSymbolType = -1
             Case 1
-                GetSymbolType = ZenveLor.enuSymbolType.CStck
+                GetSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock
             Case 2
-                GetSymbolType = ZenveLor.enuSymbolType.CFund
+                GetSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFund
             Case Else
                 System.Diagnostics.Debug.Assert(False, "unknown case")
         End Select
@@ -354,7 +354,7 @@ Public Class frmDataSettings
 
         If bEnabled And Len(sService) > 0 Then
             chkOnDemand.Checked = VelnoMex.modUtility.TIIf(goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_chkDemand", False), True, False)
-            SelectBatchDownloadComboBox(goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_cbBatchDownload", ZenveLor.enuSymbolType.CStck))
+            SelectBatchDownloadComboBox(goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_cbBatchDownload", ZenveLor.enuSymbolType.enuSymbolTypeStock))
         End If
     End Sub
 

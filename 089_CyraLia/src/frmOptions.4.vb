@@ -118,13 +118,13 @@ Partial Public Class frmOptions
             ' As with the edit-chart choice, enChartSpeed stays at the enum's zero default if no
             ' speed option is checked.
             Case optChartSpeedAnalyzeEntireChart.Checked
-                enChartSpeed = enuChartSpeed.enumChartSpeedAnalyzeEntireChart
+                enChartSpeed = enuChartSpeed.enuAnalyzeEntireChart
             Case optChartSpeedVoteLineOnly.Checked
-                enChartSpeed = enuChartSpeed.enumChartSpeedCalculateVoteLineOnly
+                enChartSpeed = enuChartSpeed.enuVoteLineOnly
             Case optChartSpeedCacheAllSignals.Checked
-                enChartSpeed = enuChartSpeed.enumChartSpeedCacheAllSignals
+                enChartSpeed = enuChartSpeed.enuCacheSignals
             Case optChartSpeedFocusListSignalOnly.Checked
-                enChartSpeed = enuChartSpeed.enumChartSpeedCacheFocusListSignal
+                enChartSpeed = enuChartSpeed.enuFocusListSignalOnly
         End Select
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "ChartSpeed", enChartSpeed)
 
@@ -162,13 +162,13 @@ Partial Public Class frmOptions
         ' earlier value remains in effect.
         If mbFilteringEnabled Then
             If optFilterBadTicks.Checked Then
-                goGlobals.BadTicksFilter = enuBadTicksFilter.eBadTicksFilter_FilterBadTicks
+                goGlobals.BadTicksFilter = enuBadTicksFilter.enuDefault
             ElseIf optFilterBadTicksOT2008.Checked Then
-                goGlobals.BadTicksFilter = enuBadTicksFilter.eBadTicksFilter_OT2008
+                goGlobals.BadTicksFilter = enuBadTicksFilter.enuOT2008
             ElseIf optFilterBadTicksVT7.Checked Then
-                goGlobals.BadTicksFilter = enuBadTicksFilter.eBadTicksFilter_VT70
+                goGlobals.BadTicksFilter = enuBadTicksFilter.enuVT7
             Else
-                goGlobals.BadTicksFilter = enuBadTicksFilter.eBadTicksFilter_Unfiltered
+                goGlobals.BadTicksFilter = enuBadTicksFilter.enuNone
             End If
             goGlobals.goIni.SaveData(INI_SECT_DATA_OPTIONS, "BadTicksFilter", goGlobals.BadTicksFilter)
             Log("Bad tick filtering set to: " & (New CUtility).BadTicksFilterString(goGlobals.BadTicksFilter))
@@ -180,17 +180,17 @@ Partial Public Class frmOptions
 
         Select Case True
             Case optModelingDataFirstUse.Checked
-                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.edudFirstUse
+                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.enuOnFirstUse
 
             Case optModelingDataWhenOpenProfile.Checked
-                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.edudOpenProfile
+                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.enuOpenProfile
 
             Case optModelingDataManual.Checked
-                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.edudManual
+                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.enuManual
 
             ' Any state where none of the three options is checked is saved as first use.
             Case Else
-                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.edudFirstUse
+                goGlobals.ModelingDataUpdate = enuModelingDataUpdate.enuOnFirstUse
         End Select
         goGlobals.goIni.SaveData(INI_SECT_DATA_OPTIONS, "OptionsModelingDataUpdate", goGlobals.ModelingDataUpdate)
 

@@ -95,11 +95,11 @@ Partial Public Class frmOptions
         chkEnableChartTabs.Checked = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "EnableChartTabs", True)
         chkNewsFundamentals.Checked = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "DownloadNewsFundamentals", True)
         ' A stored speed outside the four known values leaves every chart-speed option unchecked.
-        eChartSpeed = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "ChartSpeed", CInt(enuChartSpeed.eCS_AnalyzeEntireChart))
-        optChartSpeedAnalyzeEntireChart.Checked = (eChartSpeed = enuChartSpeed.eCS_AnalyzeEntireChart)
-        optChartSpeedVoteLineOnly.Checked = (eChartSpeed = enuChartSpeed.eCS_VoteLineOnly)
-        optChartSpeedCacheAllSignals.Checked = (eChartSpeed = enuChartSpeed.eCS_CacheAllSignals)
-        optChartSpeedFocusListSignalOnly.Checked = (eChartSpeed = enuChartSpeed.eCS_FocusListSignalOnly)
+        eChartSpeed = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "ChartSpeed", CInt(enuChartSpeed.enuAnalyzeEntireChart))
+        optChartSpeedAnalyzeEntireChart.Checked = (eChartSpeed = enuChartSpeed.enuAnalyzeEntireChart)
+        optChartSpeedVoteLineOnly.Checked = (eChartSpeed = enuChartSpeed.enuVoteLineOnly)
+        optChartSpeedCacheAllSignals.Checked = (eChartSpeed = enuChartSpeed.enuCacheSignals)
+        optChartSpeedFocusListSignalOnly.Checked = (eChartSpeed = enuChartSpeed.enuFocusListSignalOnly)
         optMultiTimeframeZoom.Checked = goGlobals.goIni.LoadData("MTCMouseWheel", "MTZoom", False)
         optMultiTimeframeCandles.Checked = Not optMultiTimeframeZoom.Checked
         chkMTZAutomatic.Checked = goGlobals.goIni.LoadData("MTCMouseWheel", "MTZAutomatic", True)
@@ -128,9 +128,9 @@ Partial Public Class frmOptions
         txtBars.Text = CStr(mtGroupSignalSettings.nLoopBack)
         mnVotingMethod = mtGroupSignalSettings.nVotingMethod
         ' Any voting method other than All or AtLeast is shown as Majority.
-        If mnVotingMethod = enuGroupVotingMethod.GV_VoteAll Then
+        If mnVotingMethod = enuGroupVotingMethod.enuAll Then
             optVoteAll.Checked = True
-        ElseIf mnVotingMethod = enuGroupVotingMethod.GV_VoteAtLeast Then
+        ElseIf mnVotingMethod = enuGroupVotingMethod.enuPercentage Then
             optVoteAtLeast.Checked = True
         Else
             optVoteMajority.Checked = True
@@ -164,11 +164,11 @@ Partial Public Class frmOptions
         If TabControlMain.TabPages.ContainsKey("tabData") Then
 
             Select Case goGlobals.BadTicksFilter
-                Case enuBadTicksFilter.eBTF_FilterBadTicks
+                Case enuBadTicksFilter.enuDefault
                     optFilterBadTicks.Checked = True
-                Case enuBadTicksFilter.eBTF_FilterBadTicksOT2008
+                Case enuBadTicksFilter.enuOT2008
                     optFilterBadTicksOT2008.Checked = True
-                Case enuBadTicksFilter.eBTF_FilterBadTicksVT7
+                Case enuBadTicksFilter.enuVT7
                     optFilterBadTicksVT7.Checked = True
                 ' Any unrecognised filter value falls back to not filtering.
                 Case Else 'default don't use badtick filter

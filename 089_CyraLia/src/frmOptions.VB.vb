@@ -58,11 +58,11 @@ Partial Public Class frmOptions
             ' last call wins. Majority is the fallback when neither of the other two buttons is
             ' checked.
             If optVoteAll.Checked Then
-                mnVotingMethod = ZenveLor.enuGroupVotingMethod.Unanimous
+                mnVotingMethod = ZenveLor.enuGroupVotingMethod.enuAll
             ElseIf optVoteAtLeast.Checked Then
-                mnVotingMethod = ZenveLor.enuGroupVotingMethod.VoteAtLeast
+                mnVotingMethod = ZenveLor.enuGroupVotingMethod.enuPercentage
             Else
-                mnVotingMethod = ZenveLor.enuGroupVotingMethod.Majority
+                mnVotingMethod = ZenveLor.enuGroupVotingMethod.enuMajority
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), NativeInfoStack)
             LogError(ex, _

@@ -732,7 +732,7 @@ Friend Class frmPatternExamples
             dDate = dDate.Date.AddHours(23).AddMinutes(59)
         End If
 
-        If Not (moSymbol Is Nothing) And (mnPeriodicity <> enuPeriodicity.None) And (mnCompression <> 0) Then
+        If Not (moSymbol Is Nothing) And (mnPeriodicity <> enuPeriodicity.enuPeriodInvalid) And (mnCompression <> 0) Then
             moChart.RightDate = CProfile.GetDefaultTP(mnPeriodicity, mnCompression).MakeTradeDate(dDate.AddSeconds(1))
         Else
             moChart.RightDate = dDate

@@ -196,12 +196,12 @@ Public Class frmPlottableSettings
         For n = 0 To moPlottable.NumParameters - 1
             ' Any lower-bound parameter forces a full recalc on rollback, whether or not it was
             ' edited.
-            If moPlottable.ParameterType(n) = enuParamType.TYPE_LOWER_BOUND Then
+            If moPlottable.ParameterType(n) = enuParamType.enuParamTypePeriod Then
                 mbRecalcAll = True
             End If
             ' Label-only parameters hold text, so they are restored through the string value. All
             ' others are restored through the numeric value.
-            If moPlottable.ParameterType(n) = enuParamType.TYPE_LABEL_ONLY Then
+            If moPlottable.ParameterType(n) = enuParamType.enuParamTypeString Then
                 moPlottable.ParameterValueString(n) = moCopy.ParameterValueString(n)
             Else
                 moPlottable.ParameterValue(n) = moCopy.ParameterValue(n)
@@ -224,14 +224,14 @@ Public Class frmPlottableSettings
         If mbParamSettingOnly Then Exit Sub
 
         If bRecalcAll Then
-            moPicture.RecalcChart(enuRecalcChart.RECALC_UPDATE_CURRENT_TRACE, moPlot)
+            moPicture.RecalcChart(enuRecalcChart.enuRecalcChartRefresh, moPlot)
             ' A full recalculation can rebuild the plot's child, so the plottable is fetched again
             ' and the control is repointed. Otherwise later edits and ReverseChanges would go to
             ' the old object. moCopy stays the clone made when the form opened.
             moPlottable = moPlot.GetChild
             ctlPlottableSettings.Plottable = moPlottable
         Else
-            moPicture.RecalcChart(enuRecalcChart.RECALC_UPDATE_CALCULATED_DATA, moPlot)
+            moPicture.RecalcChart(enuRecalcChart.enuRecalcChartSystemPlot, moPlot)
         End If
     End Sub
 
@@ -339,7 +339,7 @@ Public Class frmPlottableSettings
                 ' mbRecalcAll only ever turns on. After one lower-bound or label-only parameter
                 ' changes, every later recalc in this dialog is a full one. A negative nParam
                 ' skips the type lookup but still recalcs and marks a change.
-                mbRecalcAll = Me.mbRecalcAll Or (moPlottable.ParameterType(nParam) = enuParamType.TYPE_LOWER_BOUND Or moPlottable.ParameterType(nParam) = enuParamType.TYPE_LABEL_ONLY)
+                mbRecalcAll = Me.mbRecalcAll Or (moPlottable.ParameterType(nParam) = enuParamType.enuParamTypePeriod Or moPlottable.ParameterType(nParam) = enuParamType.enuParamTypeString)
             End If
             RecalcPlot(mbRecalcAll)
             mbChanges = True

@@ -144,9 +144,9 @@ Friend Class frmSeasonalitySettings
     ''' <remarks></remarks>
     Private Sub InitializePeriods(ByVal nSelectPeriod As enuSeasonalityPeriodicity, ByVal bAutoPeriod As Boolean)
         'Initialize period array
-        Dim anPeriod() As enuSeasonalityPeriodicity = New enuSeasonalityPeriodicity() {enuSeasonalityPeriodicity.enuQuarterOfYear, enuSeasonalityPeriodicity.enuMonthOfYear, _
-                                                                                       enuSeasonalityPeriodicity.enuWeekOfYear, enuSeasonalityPeriodicity.enuWeekOfQuarter, _
-                                                                                       enuSeasonalityPeriodicity.enuDayOfMonth, enuSeasonalityPeriodicity.enuDayOfWeek, enuSeasonalityPeriodicity.enuHourOfWeek, enuSeasonalityPeriodicity.enuHourOfDay}
+        Dim anPeriod() As enuSeasonalityPeriodicity = New enuSeasonalityPeriodicity() {enuSeasonalityPeriodicity.enuSeasonalityQuarterly, enuSeasonalityPeriodicity.enuSeasonalityMonthly, _
+                                                                                       enuSeasonalityPeriodicity.enuSeasonalityWeekOfYear, enuSeasonalityPeriodicity.enuSeasonalityWeekOfQuarter, _
+                                                                                       enuSeasonalityPeriodicity.enuSeasonalityDayOfMonth, enuSeasonalityPeriodicity.enuSeasonalityDayOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfWeek, enuSeasonalityPeriodicity.enuSeasonalityHourOfDay}
         Dim asPeriod() As String = New String() {"Quarter of Year", "Month of Year", "Week of Year", "Week of Quarter", "Day of Month", "Day of Week", "Hour of Week", "Hour of Day"}
 
         ' The Auto caption depends on whether the main periodicity is intraday.

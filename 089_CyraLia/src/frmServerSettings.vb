@@ -48,7 +48,7 @@ Public Class frmServerSettings
                                               MsgBoxStyle.Question, sTitle)))
 
         If (bModifySettings And RetryRTLogin = True) Then
-            goMouse.Pointer = enuMousePointers.vbDefault
+            goMouse.Pointer = enuMousePointers.enuDefault
             mbRetry = True
             If Me.Visible = True Then
                 If Me.Enabled Then Me.BringToFront()

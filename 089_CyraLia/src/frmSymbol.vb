@@ -133,14 +133,14 @@ Partial Public Class frmSymbol
                ' for a stock coming from a source list.
                EnableGroupCtl(mbNoCommodities)
 
-               If (mnType = enuSymbolType.INS_FOREX) Then
+               If (mnType = enuSymbolType.enuSymbolTypeForex) Then
                    Text = TL("Add Forex")
-               ElseIf (mnType = enuSymbolType.INS_FUTURE) Then
+               ElseIf (mnType = enuSymbolType.enuSymbolTypeFuture) Then
                    Text = TL("Add Future")
                Else
                    Text = TL("Add Symbol To Database")
 
-                   If (mnType = enuSymbolType.INS_STOCK) And (mbSourceList = True) Then
+                   If (mnType = enuSymbolType.enuSymbolTypeStock) And (mbSourceList = True) Then
                        EnableGroupCtl(True)
                    End If
 
@@ -149,8 +149,8 @@ Partial Public Class frmSymbol
                ' This must run before FillSymbolType, whose Case Else would report INS_ALL or 0
                ' as out of range. The title above is chosen first, so these get the generic
                ' title.
-               If (mnType = enuSymbolType.INS_ALL) Or (mnType = 0) Then
-                   mnType = enuSymbolType.INS_STOCK
+               If (mnType = enuSymbolType.enuSymbolTypeInvalid) Or (mnType = 0) Then
+                   mnType = enuSymbolType.enuSymbolTypeStock
                End If
 
                ' fill the symbol type combobox with the initial type
@@ -224,7 +224,7 @@ Partial Public Class frmSymbol
                ' rather than the combo.
                mnType = GetSymbolType()
 
-               If (mnType = enuSymbolType.INS_FOREX Or mnType = enuSymbolType.INS_FUTURE) Then
+               If (mnType = enuSymbolType.enuSymbolTypeForex Or mnType = enuSymbolType.enuSymbolTypeFuture) Then
                    cmbBaseSymbol.Enabled = True
                    lblBaseSymbol.Enabled = True
                    ' The base list is built from the symbol text at this moment. Editing the
@@ -319,7 +319,7 @@ Partial Public Class frmSymbol
            ' the type index was already at that value, no event fires and the combo is not
            ' refilled. FindString returns -1 when nothing starts with sBaseSym, which leaves no
            ' selection.
-           If (tSymbol.nType = enuSymbolType.INS_FOREX) OrElse (tSymbol.nType = enuSymbolType.INS_FUTURE) Then
+           If (tSymbol.nType = enuSymbolType.enuSymbolTypeForex) OrElse (tSymbol.nType = enuSymbolType.enuSymbolTypeFuture) Then
 
                cmbBaseSymbol.SelectedIndex = cmbBaseSymbol.FindString(tSymbol.sBaseSym)
            Else
@@ -328,7 +328,7 @@ Partial Public Class frmSymbol
 
            ' Future, forex and fund entries keep their type fixed. Only stock and index can be
            ' switched.
-           cmbSymbolType.Enabled = If(tSymbol.nType = enuSymbolType.INS_FUTURE OrElse tSymbol.nType = enuSymbolType.INS_FOREX OrElse tSymbol.nType = enuSymbolType.INS_FUND, False, True)
+           cmbSymbolType.Enabled = If(tSymbol.nType = enuSymbolType.enuSymbolTypeFuture OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeForex OrElse tSymbol.nType = enuSymbolType.enuSymbolTypeFund, False, True)
 
        End Function
 
@@ -392,15 +392,15 @@ Partial Public Class frmSymbol
            ' These indexes must match the insertion order in InitializeType. ValidateData also
            ' relies on 3 being Future and 4 being Forex.
            Select Case nType
-               Case enuSymbolType.INS_FUND
+               Case enuSymbolType.enuSymbolTypeFund
                    cmbSymbolType.SelectedIndex = 2
-               Case enuSymbolType.INS_INDEX
+               Case enuSymbolType.enuSymbolTypeIndex
                    cmbSymbolType.SelectedIndex = 1
-               Case enuSymbolType.INS_STOCK
+               Case enuSymbolType.enuSymbolTypeStock
                    cmbSymbolType.SelectedIndex = 0
-               Case enuSymbolType.INS_INDIV_FUTURE, enuSymbolType.INS_FUTURE
+               Case enuSymbolType.enuSymbolTypeFutureSpread, enuSymbolType.enuSymbolTypeFuture
                    cmbSymbolType.SelectedIndex = 3
-               Case enuSymbolType.INS_FOREX, enuSymbolType.INS_CROSSRATE
+               Case enuSymbolType.enuSymbolTypeForex, enuSymbolType.enuSymbolTypeForexBase
                    cmbSymbolType.SelectedIndex = 4
                ' Selecting -1 leaves no type, so ValidateData will refuse OK until the user picks
                ' one.
@@ -549,16 +549,16 @@ Partial Public Class frmSymbol
 
            'The symbol types are converted here to the matching
            'CommoditySubType values used in the Commodities table
-           If nType = enuSymbolType.INS_FUTURE Then
-               nType = enuSymbolType.INS_INDIV_FUTURE
-           ElseIf nType = enuSymbolType.INS_FOREX Then
-               nType = enuSymbolType.INS_CROSSRATE
+           If nType = enuSymbolType.enuSymbolTypeFuture Then
+               nType = enuSymbolType.enuSymbolTypeFutureSpread
+           ElseIf nType = enuSymbolType.enuSymbolTypeForex Then
+               nType = enuSymbolType.enuSymbolTypeForexBase
            Else 'no type given =
                ' Other types have no base symbol, so the combo stays empty.
                Exit Sub  'Exit sub - don't fill combo
            End If
 
-           If (nType = enuSymbolType.INS_INDIV_FUTURE) Then
+           If (nType = enuSymbolType.enuSymbolTypeFutureSpread) Then
                ' This guesses the future's root from the symbol length. A 4-character "ABCD"
                ' gives "AB", a 3-character "ABC" gives "A", and any other length uses the whole
                ' symbol.
@@ -746,7 +746,7 @@ Partial Public Class frmSymbol
        ' *************************************************************************************************
 
        Private Function ConvertCommodityNameToBaseSymbol(sCommodity As String) As String
-           If (mnType = enuSymbolType.INS_FOREX) Or (mnType = enuSymbolType.INS_FUTURE) Then
+           If (mnType = enuSymbolType.enuSymbolTypeForex) Or (mnType = enuSymbolType.enuSymbolTypeFuture) Then
                ' This depends on mnType, not on the combo text. For forex or future, "EURUSD -
                ' Euro" gives "EURUSD". Text with no space makes Substring throw, and an empty
                ' base combo does so too.
@@ -765,18 +765,18 @@ Partial Public Class frmSymbol
        Private Function GetSymbolType() As enuSymbolType
 
            ' INS_ALL is returned when nothing is selected. Load maps INS_ALL back to stock.
-           GetSymbolType = enuSymbolType.INS_ALL
+           GetSymbolType = enuSymbolType.enuSymbolTypeInvalid
 
            ' This matches on the untranslated item text. Renaming or translating the items in
            ' InitializeType would make every type come back as INS_ALL.
            Select Case UCase(CStr(cmbSymbolType.SelectedItem))
-               Case "STOCK" : GetSymbolType = enuSymbolType.INS_STOCK
-               Case "INDEX" : GetSymbolType = enuSymbolType.INS_INDEX
-               Case "FUND" : GetSymbolType = enuSymbolType.INS_FUND
+               Case "STOCK" : GetSymbolType = enuSymbolType.enuSymbolTypeStock
+               Case "INDEX" : GetSymbolType = enuSymbolType.enuSymbolTypeIndex
+               Case "FUND" : GetSymbolType = enuSymbolType.enuSymbolTypeFund
                    'Be careful here as they are not the same comp. bc
                    'Forex and Crossrate are 11 and 12
-               Case "FOREX" : GetSymbolType = enuSymbolType.INS_FOREX
-               Case "FUTURE" : GetSymbolType = enuSymbolType.INS_FUTURE
+               Case "FOREX" : GetSymbolType = enuSymbolType.enuSymbolTypeForex
+               Case "FUTURE" : GetSymbolType = enuSymbolType.enuSymbolTypeFuture
            End Select
 
        End Function

@@ -314,7 +314,7 @@ Partial Public Class frmSymbolList
 			' For futures and swaption vol, indent 1 is the group level. The user must pick an
 			' item inside a group, and the add goes through mnuAddFutures rather than straight to
 			' AddDragDropItem.
-			If mnDisplayType = enuSymbolType.sFuture OrElse mnDisplayType = enuSymbolType.sSwaptionVol Then
+			If mnDisplayType = enuSymbolType.enuSymbolTypeFuture OrElse mnDisplayType = enuSymbolType.enuCDS Then
 				If nIndent = 1 Then
 					Dim nResponse As MsgBoxResult = MsgBox(TL("Please select a Commodity/Crossrate in this group"), MsgBoxStyle.Information, "Select Commodity/Crossrate")
 					Exit Sub
@@ -326,7 +326,7 @@ Partial Public Class frmSymbolList
 				' AddDragDropItem and RemoveDragDropItem act on moOutline, so it must be set
 				' before they are called.
 				moOutline = otlSource
-				If mnDisplayType = enuSymbolType.sFuture OrElse mnDisplayType = enuSymbolType.sSwaptionVol Then
+				If mnDisplayType = enuSymbolType.enuSymbolTypeFuture OrElse mnDisplayType = enuSymbolType.enuCDS Then
 					mnuAddFutures.Show(Me, oPos.X, oPos.Y)
 				Else
 					AddDragDropItem()

@@ -163,11 +163,11 @@ Partial Public Class frmSymbolList
 
             Select Case mnDisplayType
                 Case _
-                    enuSymbolType.eStock, _
-                    enuSymbolType.eFuture, _
-                    enuSymbolType.eIndex, _
-                    enuSymbolType.eBond, _
-                    enuSymbolType.ePreferred
+                    enuSymbolType.enuSymbolTypeStock, _
+                    enuSymbolType.enuSymbolTypeFuture, _
+                    enuSymbolType.enuSymbolTypeIndex, _
+                    enuSymbolType.enuCorp, _
+                    enuSymbolType.enuSymbolTypeOptionableEquity
                     mfrmSymbol.ReSet()
                     mfrmSymbol.SymbolType = mnDisplayType
                     frmDlgResult = mfrmSymbol.ShowDialog()
@@ -178,11 +178,11 @@ Partial Public Class frmSymbolList
                         SaveSymbolIntoListANDDB(tSymbolList, True)
                     End If
                 Case _
-                    enuSymbolType.eOption, _
-                    enuSymbolType.eFutureOption
+                    enuSymbolType.enuSymbolTypeOption, _
+                    enuSymbolType.enuSymbolTypeFutureOption
                     ' The dialog works in commodity mode only for eOption; eFutureOption gets
                     ' False.
-                    mfrmCommodity.Commodity = TIIf(mnDisplayType = enuSymbolType.eOption, True, False)
+                    mfrmCommodity.Commodity = TIIf(mnDisplayType = enuSymbolType.enuSymbolTypeOption, True, False)
                     mfrmCommodity.ReSet()
                     tFullCommod.tSymbol.nType = mnDisplayType
                     frmDlgResult = mfrmCommodity.ShowDialog(Me)
@@ -248,7 +248,7 @@ Partial Public Class frmSymbolList
 
         If bAddNew = False Then
             ' Have to calculate then same way as Add symbol.
-            If tSymbolList.tSymbol.nType = enuSymbolType.eOption Then
+            If tSymbolList.tSymbol.nType = enuSymbolType.enuSymbolTypeOption Then
                 sGroup = tSymbolList.tSymbol.sGroup
             Else
                 sGroup = tSymbolList.tSymbol.sSymbol.Substring(0, 1)
@@ -264,7 +264,7 @@ Partial Public Class frmSymbolList
         mfrmCommodity.GetValues(tSymbolList)
 
         'If this is an Option add the commodity/future to the group.
-        If tSymbolList.tSymbol.nType = enuSymbolType.eOption Then
+        If tSymbolList.tSymbol.nType = enuSymbolType.enuSymbolTypeOption Then
             ' Options are grouped by the group taken from the dialog, not by the symbol's prefix.
             sGroup = tSymbolList.tSymbol.sGroup
             'Get the first digits so that the group(s) will be found
@@ -305,7 +305,7 @@ Partial Public Class frmSymbolList
 
         ' Futures and bonds also fill the futures columns. FutureSubType is given the same value
         ' as Type, and TradeSession and Source are always 0.
-        If tSymbol.nType = enuSymbolType.eFuture OrElse tSymbol.nType = enuSymbolType.eBond Then
+        If tSymbol.nType = enuSymbolType.enuSymbolTypeFuture OrElse tSymbol.nType = enuSymbolType.enuCorp Then
             SQL = "INSERT INTO " & sTableName & " (Symbol, Country, Exchange, Type, Name, NVindustry, TradeSession, Commodity, FutureSubType, Source, Contract) " & _
                     "Values('" & SQLFixup(tSymbol.sSymbol) & "', '" & SQLFixup(tSymbol.sCountry) & "', '" & SQLFixup(tSymbol.sExchange) & "', " & tSymbol.nType & ", '" & _
                     SQLFixup(tSymbol.sName) & "', '" & SQLFixup(sGroup) & "', 0, '" & SQLFixup(tSymbol.sBaseSym) & "', " & tSymbol.nType & ", 0, '" & sContract & "')"
@@ -330,7 +330,7 @@ Partial Public Class frmSymbolList
         SQL = "DELETE FROM " & sTableName & " WHERE Symbol='" & SQLFixup(tSymbol.sSymbol) & "' AND Country='" & SQLFixup(tSymbol.sCountry) & "' AND Exchange='" & SQLFixup(tSymbol.sExchange) & "' AND Type=" & tSymbol.nType & " AND NVIndustry='" & SQLFixup(sGroup) & "'"
         dbSymbols.ExecuteNonQuery(SQL)
 
-        If tSymbol.nType = enuSymbolType.eFuture OrElse tSymbol.nType = enuSymbolType.eBond Then
+        If tSymbol.nType = enuSymbolType.enuSymbolTypeFuture OrElse tSymbol.nType = enuSymbolType.enuCorp Then
             SQL = "INSERT INTO " & sTableName & " (Symbol, Country, Exchange, Type, Name, NVindustry, TradeSession, Commodity, FutureSubType, Source, Contract) " & _
                     "Values('" & SQLFixup(tSymbol.sSymbol) & "', '" & SQLFixup(tSymbol.sCountry) & "', '" & SQLFixup(tSymbol.sExchange) & "', " & tSymbol.nType & ", '" & _
                     SQLFixup(tSymbol.sName) & "', '" & SQLFixup(sGroup) & "', 0, '" & SQLFixup(tSymbol.sBaseSym) & "', " & tSymbol.nType & ", 0, '" & sContract & "')"

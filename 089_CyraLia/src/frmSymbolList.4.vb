@@ -22,7 +22,7 @@ Partial Public Class frmSymbolList
         ' duplicate.
         sSQL = "DELETE FROM " & sTableName & " WHERE Commodity='" & SQLFixup(tCommodity.tSymbol.sSymbol) & "'"
         dbSymbols.Execute(sSQL)
-        If tCommodity.tSymbol.nType = enuSymbolType.tCommodity Then
+        If tCommodity.tSymbol.nType = enuSymbolType.enuSymbolTypeCommodity Then
             ' dTickSize uses a custom format with up to 10 decimals, so values like 0.00001 are
             ' written as digits, not in exponent form.
             sSQL = "INSERT INTO " & sTableName & " (Commodity, Country, Exchange, CommoditySubType, Name, ComGroup, ExchangeNameDay, ExchangeNameNight, BrokerRoute, PFactor, Margin, Typical, Months, ContractSize, QuotedIn, FirstNotice, LastTrading, TickSize) " & "Values(" & "'" & SQLFixup(tCommodity.tSymbol.sSymbol) & "', " & "'" & SQLFixup(tCommodity.tSymbol.sCountry) & "', " & "'" & SQLFixup(tCommodity.tSymbol.sExchange) & "', " & CStr(tCommodity.tSymbol.nType) & ", " & "'" & SQLFixup(tCommodity.tSymbol.sName) & "', " & "'" & SQLFixup(sGroup) & "', " & "'" & SQLFixup(tCommodity.sDaySession) & "', " & "'" & SQLFixup(tCommodity.sNigntSession) & "', " & "'" & SQLFixup(tCommodity.sBrokerRoute) & "', " & tCommodity.fPfactor & ", " & tCommodity.fMargin & ", " & tCommodity.fTypical & ", " & "'" & SQLFixup(tCommodity.sTradingMonths) & "', " & CStr(tCommodity.nContractSize) & ", " & "'" & SQLFixup(tCommodity.sQuotedIn) & "', " & "'" & SQLFixup(tCommodity.sFNDay) & "', " & "'" & SQLFixup(tCommodity.sLastTradingDay) & "', " & tCommodity.dTickSize.ToString("0.##########") & ")"
@@ -62,7 +62,7 @@ Partial Public Class frmSymbolList
             End If
 
             Select Case mnDisplayType
-                Case enuSymbolType.tStock, enuSymbolType.tIndex, enuSymbolType.tFuture, enuSymbolType.tFund, enuSymbolType.tFutureFund
+                Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeFund
 
                     bOK = GetSymbolFromSourceList(tSymbol)
                     mfrmSymbol.SymbolType = mnDisplayType
@@ -72,11 +72,11 @@ Partial Public Class frmSymbolList
                     If nResponse <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
                     SaveSymbolIntoListANDDB(tSymbol, False)
-                Case enuSymbolType.tCommodity, enuSymbolType.tScripCommodity
+                Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeCommodity
 
                     ' The commodity form is in commodity mode only for tCommodity, not for scrip
                     ' commodities.
-                    mfrmCommodity.Commodity = TIIf(mnDisplayType = enuSymbolType.tCommodity, True, False)
+                    mfrmCommodity.Commodity = TIIf(mnDisplayType = enuSymbolType.enuSymbolTypeCommodity, True, False)
                     bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType)
 
                     mfrmCommodity.InitForm(tCommodity)
@@ -159,7 +159,7 @@ Partial Public Class frmSymbolList
 
             ' Commodities and the other commodity-table types store different columns; this split
             ' mirrors the two INSERTs in AddSymbolToListDB.
-            If nType = enuSymbolType.tCommodity Then
+            If nType = enuSymbolType.enuSymbolTypeCommodity Then
                 tCommodity.sBrokerRoute = rsTemp.Fields("Brokerroute").Value
                 tCommodity.sFNDay = rsTemp.Fields("FirstNotice").Value
                 tCommodity.tSymbol.sGroup = rsTemp.Fields("ComGroup").Value
@@ -233,9 +233,9 @@ Partial Public Class frmSymbolList
             sTableName = GetTableName(mnDisplayType, sSymbol)
 
             Select Case mnDisplayType
-                Case enuSymbolType.tFutureFund, enuSymbolType.tFuture
+                Case enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeFuture
                     bOK = GetFutureInfoFromDBDAO(goGlobals.gdbSymbols, sTableName, sSymbol, tSymbol)
-                Case enuSymbolType.tStock, enuSymbolType.tFund, enuSymbolType.tIndex
+                Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeIndex
                     bOK = GetSymbolInfo(sSymbol, Me.cmbList.Text, sCountry, sExchange, nType, sSymName, sBaseSymbol, sSymGroup, nSession)
                     If bOK Then
                         If Len(sCountry) = 0 Then
@@ -247,13 +247,13 @@ Partial Public Class frmSymbolList
                             sExchange = goTradePeriodMgr.DefaultExchange
                         End If
                         ' A type of -1 or 0 from the lookup is treated as a stock.
-                        If nType = -1 Or nType = 0 Then nType = enuSymbolType.tStock
+                        If nType = -1 Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
                         tSymbol.sSymbol = sSymbol
                         tSymbol.sName = sSymName
                         tSymbol.sExchange = sExchange
                         tSymbol.sCountry = sCountry
                         tSymbol.nType = nType
-                        If mnDisplayType = enuSymbolType.tStock Then
+                        If mnDisplayType = enuSymbolType.enuSymbolTypeStock Then
                             tSymbol.sGroup = sSymGroup
                         End If
                     End If
@@ -289,14 +289,14 @@ Partial Public Class frmSymbolList
             Dim bOK As Boolean
 
             Select Case mnDisplayType
-                Case enuSymbolType.tStock, enuSymbolType.tIndex, enuSymbolType.tFuture, enuSymbolType.tFund, enuSymbolType.tFutureFund
+                Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeFund
                     bOK = GetSymbolFromSourceList(tSymbol)
                     If bOK Then
                         ' The table follows the symbol's own type, not the display type.
                         RemoveSymbolFromListDB(tSymbol, GetTableName(tSymbol.nType, tSymbol.sSymbol))
                     End If
                     RemoveSymbolFromControl()
-                Case enuSymbolType.tCommodity, enuSymbolType.tScripCommodity
+                Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeCommodity
                     bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType)
                     If bOK Then
                         RemoveSymbolFromListDB(tCommodity.tSymbol.sSymbol)
@@ -375,18 +375,18 @@ Partial Public Class frmSymbolList
     Friend Shared Function GetTableName(ByVal nType As enuSymbolType, ByVal sSymbol As String) As String
 
         Select Case nType
-            Case enuSymbolType.tStock
+            Case enuSymbolType.enuSymbolTypeStock
                 Return "STOCKS"
-            Case enuSymbolType.tIndex
+            Case enuSymbolType.enuSymbolTypeIndex
                 Return "INDEXES"
-            Case enuSymbolType.tFund
+            Case enuSymbolType.enuSymbolTypeFund
                 ' Funds are split across two tables by an ordinal compare of the upper-cased first
                 ' character: "msft" gives 'M' and goes to Funds_MZ, while digits and anything else
                 ' below 'L' go to Funds_AL. An empty symbol throws.
                 Return CStr(IIf(Char.ToUpper(sSymbol.Chars(0)) <= "L"c, "Funds_AL", "Funds_MZ"))
-            Case enuSymbolType.tCommodity, enuSymbolType.tScripCommodity
+            Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeCommodity
                 Return "Commodities"
-            Case enuSymbolType.tFuture, enuSymbolType.tFutureFund
+            Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeFund
                 Return "Futures"
         End Select
         ' Types not listed have no table and yield Nothing.
@@ -523,11 +523,11 @@ Partial Public Class frmSymbolList
                     ' Commodities and unset display types become futures; scrip commodities become
                     ' future funds.
                     If mnDisplayType = -1 Or mnDisplayType = 0 Then
-                        nSymbolType = enuSymbolType.tFuture
-                    ElseIf mnDisplayType = enuSymbolType.tCommodity Then
-                        nSymbolType = enuSymbolType.tFuture
-                    ElseIf mnDisplayType = enuSymbolType.tScripCommodity Then
-                        nSymbolType = enuSymbolType.tFutureFund
+                        nSymbolType = enuSymbolType.enuSymbolTypeFuture
+                    ElseIf mnDisplayType = enuSymbolType.enuSymbolTypeCommodity Then
+                        nSymbolType = enuSymbolType.enuSymbolTypeFuture
+                    ElseIf mnDisplayType = enuSymbolType.enuSymbolTypeCommodity Then
+                        nSymbolType = enuSymbolType.enuSymbolTypeFund
                         'use rest of symbol name as folder name, add folder.
                         If sGroupName.Length > 3 Then
                             .tSymbol.sGroup = sGroupName.Substring(0, 3)

@@ -127,12 +127,12 @@ Partial Public Class frmSymbolList
 
         oMenu.Initialize("AddFuture", "AddFuture", False)
 
-        If nType = enuSymbolType.EXCHANGE_SPOT Then
+        If nType = enuSymbolType.enuSymbolTypeCommodity Then
             ' The numeric suffix is all that tells items apart. The spot "Specific Contract" is
             ' AddFuture_7, while the futures one is AddFuture_3.
             oMenu.AddItem("Spot Contract, Composite", "AddFuture_" & 6, False)
             oMenu.AddItem("Specific Contract", "AddFuture_" & 7, False)
-        ElseIf nType = enuSymbolType.EXCHANGE_FUTURE Then
+        ElseIf nType = enuSymbolType.enuSymbolTypeFuture Then
             oMenu.AddItem("Next Contract", "AddFuture_" & 1, False)
             oMenu.AddItem("Specific Contract", "AddFuture_" & 3, False)
             oMenu.AddItem("Continuous Contract", "AddFuture_" & 5, False)

@@ -346,7 +346,7 @@ Private Sub cmdAddSymbol_Click(ByVal sender As System.Object, ByVal e As System.
 
 	Try
 
-		AddSymbolToFL(enuSymbolType.Invalid)
+		AddSymbolToFL(enuSymbolType.enuSymbolTypeInvalid)
 
 	Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
 		modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError), True)
@@ -397,17 +397,17 @@ Private Sub AddSymbolToFL(ByVal nType As enuSymbolType)
 	' database is refused. If it is not found there, bFound stays False and every list is searched
 	' below.
 	Select Case Me.mnDisplayType
-		Case enuSymbolType.Invalid, enuSymbolType.Equity, enuSymbolType.Bond, enuSymbolType.Index
+		Case enuSymbolType.enuSymbolTypeInvalid, enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuCorp, enuSymbolType.enuSymbolTypeIndex
 			bFound = GetSymbolInfo(txtAddSymbol.Text, cmbList.Text, sCountry, sExchange, nType, sName, sIndustry, nTradeSession)
-		Case enuSymbolType.Futures, enuSymbolType.Option
+		Case enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeOption
 			bFound = GetFutureInfo(txtAddSymbol.Text, cmbList.Text, sCountry, sExchange, nType, sName, sIndustry, nTradeSession)
-		Case enuSymbolType.Spot
-			If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.Spot, True) Then
+		Case enuSymbolType.enuSymbolTypeCommodity
+			If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.enuSymbolTypeCommodity, True) Then
 				MsgBox("This symbol '" & txtAddSymbol.Text & "' can't be automatically added or charted", MsgBoxStyle.Information, TL("Add Symbol Failure"))
 				Exit Sub
 			End If
-		Case enuSymbolType.Forex
-			If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.Forex, True) Then
+		Case enuSymbolType.enuSymbolTypeForex
+			If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.enuSymbolTypeForex, True) Then
 				MsgBox("This symbol '" & txtAddSymbol.Text & "' can't be automatically added or charted", MsgBoxStyle.Information, TL("Add Symbol Failure"))
 				Exit Sub
 			End If
@@ -427,7 +427,7 @@ Private Sub AddSymbolToFL(ByVal nType As enuSymbolType)
 
 	If Not bFound Then
 		'Now look for a commodity from spot, futures, or forex
-		If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.Invalid, True) Then
+		If GetCommodityFromDB(txtAddSymbol.Text, tComm, enuSymbolType.enuSymbolTypeInvalid, True) Then
 			MsgBox("This symbol '" & txtAddSymbol.Text & "' can't be automatically added or charted", MsgBoxStyle.Information, TL("Add Symbol Failure"))
 			Exit Sub
 		End If
@@ -440,7 +440,7 @@ Private Sub AddSymbolToFL(ByVal nType As enuSymbolType)
 	' The dialog also opens when a symbol was found but country, exchange or type is missing. If
 	' the dialog is cancelled, bFound keeps its value, so such a symbol is still added with the
 	' fields it has.
-	If Not bFound Or Len(sCountry) = 0 Or Len(sExchange) = 0 Or nType = enuSymbolType.Invalid Then
+	If Not bFound Or Len(sCountry) = 0 Or Len(sExchange) = 0 Or nType = enuSymbolType.enuSymbolTypeInvalid Then
 		mfrmSymbol.ReSet()
 		mfrmSymbol.InitSymbol(txtAddSymbol.Text)
 		mfrmSymbol.SymbolType = Me.mnDisplayType

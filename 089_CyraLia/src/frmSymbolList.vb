@@ -52,35 +52,35 @@ Partial Public Class frmSymbolList
 		
 		If bCommAndFutureOnly Then
 			If StrComp(cmbList.Text, "FOREX Crossrates", CompareMethod.Text) = 0 Then
-				GetSymbolTypeFromDisplayName = enuSymbolType.enuForex
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeForex
 			ElseIf StrComp(cmbList.Text, "Commodities", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFutures
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFuture
 			ElseIf StrComp(cmbList.Text, "GXTrader", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFutures
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFuture
 			ElseIf StrComp(cmbList.Text, "FOREX Contracts", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFuturesOption
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFutureOption
 			ElseIf StrComp(cmbList.Text, "Futures Contracts", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuIndexOption
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeOption
 			Else
 				GetSymbolTypeFromDisplayName = -1
 			End If
 		Else
 			If StrComp(cmbList.Text, "FOREX Crossrates", CompareMethod.Text) = 0 Then
-				GetSymbolTypeFromDisplayName = enuSymbolType.enuForex
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeForex
 			ElseIf StrComp(cmbList.Text, "Commodities", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFutures
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFuture
 			ElseIf StrComp(cmbList.Text, "GXTrader", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFutures
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFuture
 			ElseIf StrComp(cmbList.Text, "FOREX Contracts", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuFuturesOption
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFutureOption
 			ElseIf StrComp(cmbList.Text, "Futures Contracts", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuIndexOption
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeOption
 			ElseIf StrComp(cmbList.Text, "All Stocks", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuCompositeStocks
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeComposite
 			ElseIf StrComp(cmbList.Text, "Indexes", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuIndex
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeIndex
 			ElseIf StrComp(cmbList.Text, "Funds (A-L)", CompareMethod.Text) = 0 Or StrComp(cmbList.Text, "Funds (M-Z)", CompareMethod.Text) = 0 Then 
-				GetSymbolTypeFromDisplayName = enuSymbolType.EnuMutualFunds
+				GetSymbolTypeFromDisplayName = enuSymbolType.enuSymbolTypeFund
 			Else
 				GetSymbolTypeFromDisplayName = -1
 			End If
@@ -217,7 +217,7 @@ Partial Public Class frmSymbolList
 			'Get the text
 			sItem = oOutline.List(lRow)
 			nItem2 = sItem.IndexOf(vbTab)
-			If nItem2 <> -1 And mnDisplayType <> enuSymbolType.EnuIndustry Then
+			If nItem2 <> -1 And mnDisplayType <> enuSymbolType.enuSymbolTypeGroup Then
 				'Compare the symbol with the first part of the string
 				'Remember that old lists contain Symbol, description tabs
 				sItem = sItem.Substring(0, nItem2)
@@ -457,7 +457,7 @@ Partial Public Class frmSymbolList
 			'Get values
 			bGroup = nLevel = enuOLLevels.olLevelOne
 			sItem = moOutline.List(nItem)
-			If nLevel = enuOLLevels.olLevelTwo AndAlso mnDisplayType <> enuSymbolType.EnuIndustry AndAlso sItem.IndexOf(vbTab) >= 0 Then
+			If nLevel = enuOLLevels.olLevelTwo AndAlso mnDisplayType <> enuSymbolType.enuSymbolTypeGroup AndAlso sItem.IndexOf(vbTab) >= 0 Then
 				sItem = sItem.Substring(0, sItem.IndexOf(vbTab)).Trim
 			End If
 			
@@ -473,7 +473,7 @@ Partial Public Class frmSymbolList
 			If GetSymbolInfo(sItem, cmbList.Text, sCountry, sExchange, nType, sName, sBaseSymbol, nTradeSession) Then
 				If Len(sCountry) = 0 Then sCountry = goTradePeriodMgr.DefaultCountry
 				If (Len(sExchange) = 0) Or (StrComp(sExchange, "N/A", CompareMethod.Text) = 0) Then sExchange = goTradePeriodMgr.DefaultExchange
-				If nType = -1 Or nType = 0 Then nType = enuSymbolType.enuSTock
+				If nType = -1 Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
 				
 				'Now it is possible to have the same symbol in multiple groups.  As a result we want to also check the group when adding the symbol.
 				'Here we need to send the group
@@ -561,10 +561,10 @@ Partial Public Class frmSymbolList
 		If bCapable Then
 			goMouse.Done()
 			goMouse.DropSupported = True
-			goMouse.Pointer = enuMousePointers.enuAddSymbolMP
+			goMouse.Pointer = enuMousePointers.enuArrow
 		Else
 			goMouse.Done()
-			goMouse.Pointer = enuMousePointers.enuNoDropMP
+			goMouse.Pointer = enuMousePointers.enuNoDrop
 			goMouse.DropSupported = False
 		End If
 		

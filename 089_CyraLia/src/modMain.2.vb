@@ -52,6 +52,8 @@ Module modMain
     Friend goPatternMgr As VTPatternEngine110.CPatternManager
     Friend goSecurity As CSecurity
     Friend glChartCounter As Integer
+    Friend goChartTemplateMgr As CChartTemplateMgr
+    Friend gbDebug As Boolean
 
     Friend mfrmPatternExamples As frmPatternExamples
 

@@ -19,6 +19,19 @@ Public Class CSubscription
     Dim mnNumEntitlements As Integer
     Dim matEntitlements() As TypeEntitlementItem
 
+    ''' <summary>
+    ''' sEntitlements is the subscription as the gateway writes an entitlement: its name, code
+    ''' name, flags and items apart by "|" (a bare name has no items).
+    ''' </summary>
+    Public Sub New(ByVal sEntitlements As String, ByVal dMarketDate As DateTime, ByVal dLastUpdated As DateTime)
+        Dim bMonthly As Boolean, sOptionHier As String = Nothing
+
+        msEntitlements = sEntitlements
+        ParseEntitlements(sEntitlements, msName, msType, bMonthly, mbIntradayUpdates, sOptionHier, matEntitlements, mnNumEntitlements)
+        mdMarketDate = dMarketDate
+        mdLastUpdated = dLastUpdated
+    End Sub
+
     Public ReadOnly Property EntitlementsString() As String
         Get
             Const sEH As String = "EntitlementsString"

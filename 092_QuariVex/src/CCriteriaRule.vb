@@ -46,6 +46,78 @@ Public Class CCriteriaRule
 	Private mbIsUsingPercentage As Boolean
 #End Region
 
+#Region " Constructors "
+	''' <summary>
+	''' A formula rule: its text is also its filter. The caller sets the rule type.
+	''' </summary>
+	Public Sub New(ByVal sRuleText As String)
+		Me.New(sRuleText, sRuleText, enuCriteriaRuleType.enuBlank)
+	End Sub
+
+	Public Sub New(ByVal sRuleText As String, ByVal sSQLText As String, ByVal nType As enuCriteriaRuleType)
+		msRuleText = sRuleText
+		msSQLText = sSQLText
+		mnCriteriaType = nType
+		moTimeframe = New CPeriod(enuPeriodicity.enuPeriodDaily, 1)
+		mnTradingSession = enuTradingSession.enuRTH
+		mbIsEditable = True
+		mbIsViewable = True
+		mbIsDeletable = True
+		mbIsClonable = True
+	End Sub
+
+	''' <summary>
+	''' A fundamental field rule (a list's sort by a field): the field itself, no bounds.
+	''' </summary>
+	Public Sub New(ByVal sFieldShortName As String, ByVal sFieldDisplayName As String)
+		Me.New(sFieldDisplayName, "[" & sFieldShortName & "]", enuCriteriaRuleType.enuFundamentalField)
+		msFieldShortName = sFieldShortName
+		msFieldDisplayName = sFieldDisplayName
+	End Sub
+
+	''' <summary>
+	''' A range rule with one bound: the upper one when bUpper, else the lower one.
+	''' </summary>
+	Public Sub New(ByVal sFieldShortName As String, ByVal sFieldDisplayName As String, ByVal decValue As Decimal, ByVal bUpper As Boolean, Optional ByVal bUsePercent As Boolean = False)
+		Me.New(sFieldShortName, sFieldDisplayName)
+		mbIsUsingPercentage = bUsePercent
+		If bUpper Then
+			SetRange(enuCriteriaRuleType.enuFundamentalRangeUpperOnly, 0, decValue)
+		Else
+			SetRange(enuCriteriaRuleType.enuFundamentalRangeLowerOnly, decValue, 0)
+		End If
+	End Sub
+
+	Public Sub New(ByVal sFieldShortName As String, ByVal sFieldDisplayName As String, ByVal decUpperValue As Decimal, ByVal decLowerValue As Decimal, Optional ByVal bUsePercent As Boolean = False)
+		Me.New(sFieldShortName, sFieldDisplayName)
+		mbIsUsingPercentage = bUsePercent
+		SetRange(enuCriteriaRuleType.enuFundamentalRangeBoth, decLowerValue, decUpperValue)
+	End Sub
+
+	''' <summary>
+	''' The bounds, the filter and the text of a range rule, as the list manager's UpdateRule_Range
+	''' writes them.
+	''' </summary>
+	Private Sub SetRange(ByVal nType As enuCriteriaRuleType, ByVal decLower As Decimal, ByVal decUpper As Decimal)
+		Dim sPercent As String = TIIf(mbIsUsingPercentage, "%", "")
+
+		mnCriteriaType = nType
+		mdecLowerValue = decLower
+		mdecUpperValue = decUpper
+		Select Case nType
+			Case enuCriteriaRuleType.enuFundamentalRangeBoth
+				msSQLText = String.Format("[{0}] >= {1} AND [{0}] <= {2} AND [{0}] IS NOT NULL", msFieldShortName, NumericToUS(decLower), NumericToUS(decUpper))
+				msRuleText = String.Format("{0} {1}{3} To {2}{3}", msFieldDisplayName, decLower, decUpper, sPercent)
+			Case enuCriteriaRuleType.enuFundamentalRangeLowerOnly
+				msSQLText = String.Format("[{0}] >= {1} AND [{0}] IS NOT NULL", msFieldShortName, NumericToUS(decLower))
+				msRuleText = String.Format("{0} >= {1}{2}", msFieldDisplayName, decLower, sPercent)
+			Case enuCriteriaRuleType.enuFundamentalRangeUpperOnly
+				msSQLText = String.Format("[{0}] <= {1} AND [{0}] IS NOT NULL", msFieldShortName, NumericToUS(decUpper))
+				msRuleText = String.Format("{0} <= {1}{2}", msFieldDisplayName, decUpper, sPercent)
+		End Select
+	End Sub
+#End Region
+
 	Public Property Name() As String
 		Get
 			Dim sNativeStack As String = String.Empty

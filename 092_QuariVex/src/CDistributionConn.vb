@@ -52,7 +52,7 @@ Public Class CDistributionConn
 
         Dim oConnInfo As System.Net.IPEndPoint
         Dim oIPAddress As System.Net.IPAddress
-        Dim sConnectInfo As String = modGeneral.LoadStringFromIni(modPrilaVikMain.gsOmniDataINI, "OmniData", "DistrSrv", "")
+        Dim sConnectInfo As String = modGeneral.LoadStringFromIni(gsOmniDataINI, "OmniData", "DistrSrv", "")
 
         If sConnectInfo.Length <> 0 Then
             msHost = sConnectInfo.Substring(0, sConnectInfo.IndexOf(":"))
@@ -914,7 +914,7 @@ Public Class CDistributionConn
 
         oQuote.bSuccess = False
         With oOutput
-            .Type = modCommDataFeed.enuDataCommand.enuGetSingleQuote
+            .Type = modCommDataFeed.enuDataCommand.enuQuote
             .SetString(1, sSymbol)
             .SetString(2, sCountry)
             .SetString(3, sExchange)
@@ -973,7 +973,7 @@ Public Class CDistributionConn
             anType(i) = oQuote.anType(i)
         Next i
         With oOutput
-            .Type = modCommDataFeed.enuDataCommand.enuMultiGetQuote
+            .Type = modCommDataFeed.enuDataCommand.enuMultiQuote
             .SetInt(1, oQuote.nNumSymbols)
             .SetStringArray(2, oQuote.asSymbol)
             .SetStringArray(3, oQuote.asCountry)
@@ -1407,29 +1407,29 @@ Public Class CDistributionConn
         With oOutput
             .Type = CType(IIf(oResult.bData, enuDataCommand.enuDataUpdate, enuDataCommand.enuSubscriptionsUpdate), enuDataCommand)
             .SetString(0, oResult.sCountry)
-            .SetByte(enuFilterType.ftSymbolType, oResult.nSymbolType)
+            .SetByte(enuDataUpdate.enuSymbolType, oResult.nSymbolType)
             If oResult.nSymbolType = enuSymbolType.enuSymbolTypeOption AndAlso oResult.dQuotesCompleteDate >= Today.Date Then
                 If (Now.TimeOfDay < New TimeSpan(17, 15, 0)) Then
-                    .SetDate(enuFilterType.ftQuotesDate, oResult.dQuotesCompleteDate.AddDays(-1))
+                    .SetDate(enuDataUpdate.enuLastCompleteDate, oResult.dQuotesCompleteDate.AddDays(-1))
                 Else
-                    .SetDate(enuFilterType.ftQuotesDate, oResult.dQuotesCompleteDate)
+                    .SetDate(enuDataUpdate.enuLastCompleteDate, oResult.dQuotesCompleteDate)
                 End If
             Else
-                .SetDate(enuFilterType.ftQuotesDate, oResult.dQuotesCompleteDate)
+                .SetDate(enuDataUpdate.enuLastCompleteDate, oResult.dQuotesCompleteDate)
             End If
-            .SetDate(enuFilterType.ftLastUpdated, oResult.dQuotesLastUpdated)
-            .SetDate(enuFilterType.ftFundamentalsDate, oResult.dFundamentalsDate)
-            .SetDate(enuFilterType.ftFundamentalsLastUpdated, oResult.dFundamentalsLastUpdated)
-            .SetDate(enuFilterType.ftFundamentalsHistoryLastUpdated, oResult.dFundamentalsHistoryLastUpdated)
+            .SetDate(enuDataUpdate.enuLastUpdatedDate, oResult.dQuotesLastUpdated)
+            .SetDate(enuDataUpdate.enuFundamentalsDate, oResult.dFundamentalsDate)
+            .SetDate(enuDataUpdate.enuFundamentalsLastUpdated, oResult.dFundamentalsLastUpdated)
+            .SetDate(enuDataUpdate.enuFundamentalsHistoryLastUpdated, oResult.dFundamentalsHistoryLastUpdated)
             .SetShort(20, n)
             If n <> 0 Then
-                .SetStringArray(enuFilterType.ftSymbolNameArray, asName)
-                .SetDateArray(enuFilterType.ftQuotesDateArray, adDate)
-                .SetDateArray(enuFilterType.ftLastUpdatedArray, adDate2)
+                .SetStringArray(enuDataUpdate.enuSubscriptionsList, asName)
+                .SetDateArray(enuDataUpdate.enuSubscriptionsDateList, adDate)
+                .SetDateArray(enuDataUpdate.enuSubscriptionsLastUpdatedList, adDate2)
             End If
-            .SetDate(enuFilterType.ftDataCDDate, oResult.dDataCDDate)
-            .SetString(enuFilterType.ftDBVersion, oResult.sDBVersion)
-            .SetString(enuFilterType.ftOSVersion, oResult.sOSVersion)
+            .SetDate(enuDataUpdate.enuDataCDDate, oResult.dDataCDDate)
+            .SetString(enuDataUpdate.enuDatabaseVersion, oResult.sDBVersion)
+            .SetString(enuDataUpdate.enuOmniScanDbVersion, oResult.sOSVersion)
             .SetShort(4, oResult.nNumFilesRequest)
             If oResult.nNumFilesRequest > 0 Then
                 .SetDateArray(5, oResult.adDateRecorded)
@@ -1441,15 +1441,15 @@ Public Class CDistributionConn
                 Next x
                 .SetByteArray(8, anType)
             End If
-            .SetByte(enuFilterType.ftOmniDataInstalled, CByte(oResult.bOmniDataInstalled))
-            .SetByte(enuFilterType.ftOmniDataFeedSelected, CByte(oResult.bOmniDataFeedSelected))
+            .SetByte(enuDataUpdate.enuOmniDataCDInstalled, CByte(oResult.bOmniDataInstalled))
+            .SetByte(enuDataUpdate.enuOmniDataFeedSelected, CByte(oResult.bOmniDataFeedSelected))
             If oResult.dSplitsDownloadDate <> Nothing Then
-                .SetDate(enuFilterType.ftSplitsDownloadDate, oResult.dSplitsDownloadDate)
+                .SetDate(enuDataUpdate.enuDownloadSplitsDate, oResult.dSplitsDownloadDate)
             End If
-            .SetByte(enuFilterType.ftDownloadPremiumSubscriptions, CByte(oResult.bDownloadPremiumSubscriptions))
-            .SetByte(enuFilterType.ftDownloadCurrentFundamentals, CByte(oResult.bDownloadCurrentFundamentals))
-            .SetByte(enuFilterType.ftDownloadHistoricalFundamentals, CByte(oResult.bDownloadHistoricalFundamentals))
-            .SetByte(enuFilterType.ftDownloadOptionsModelingData, CByte(oResult.bDownloadOptionsModelingData))
+            .SetByte(enuDataUpdate.enuRequestPremiumSubscriptionsUpdate, CByte(oResult.bDownloadPremiumSubscriptions))
+            .SetByte(enuDataUpdate.enuRequestFundamentalsCurrentUpdate, CByte(oResult.bDownloadCurrentFundamentals))
+            .SetByte(enuDataUpdate.enuRequestFundamentalsHistoryUpdate, CByte(oResult.bDownloadHistoricalFundamentals))
+            .SetByte(enuDataUpdate.enuRequestOptionsModelingDataUpdate, CByte(oResult.bDownloadOptionsModelingData))
 
         End With
         moConnection.QueueOutput(oOutput)

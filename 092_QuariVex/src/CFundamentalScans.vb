@@ -34,6 +34,10 @@ Public Class CFundamentalScans
 
     Public Event FundamentalFieldsChanged()
 
+    Public Sub New(ByVal nSymbolType As enuSymbolType)
+        mnSymbolType = nSymbolType
+    End Sub
+
     Public Sub Initialize()
         Dim sLastMethod As String = ""
         Try

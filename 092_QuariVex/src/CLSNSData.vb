@@ -155,7 +155,7 @@ Imports VelnoMex
             ' These list names must parse back in GetSymbols. "ALL Funds" loses its "ALL " prefix,
             ' and "Funds A-L" or "Funds M-Z" pick the fund group. With the authorization the ETFs
             ' entry goes in slot 5, giving 6 lists instead of 5.
-            Case eSymbolType.ALL
+            Case enuSymbolType.enuSymbolTypeInvalid
                 nNumLists = 5
                 If goSecurity.AuthorizedGroupTrader3() Then nNumLists += 1
                 ReDim asCurrentLists(nNumLists - 1)
@@ -166,7 +166,7 @@ Imports VelnoMex
                 asCurrentLists(4) = "Industry Groups"
                 If goSecurity.AuthorizedGroupTrader3() Then asCurrentLists(5) = "ETFs"
 
-            Case eSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 nNumLists = 3
                 If goSecurity.AuthorizedGroupTrader3() Then nNumLists += 1
                 ReDim asCurrentLists(nNumLists - 1)
@@ -177,17 +177,17 @@ Imports VelnoMex
                     asCurrentLists(3) = "ETFs"
                 End If
 
-            Case eSymbolType.MutualFunds
+            Case enuSymbolType.enuSymbolTypeFund
                 nNumLists = 1
                 ReDim asCurrentLists(nNumLists - 1)
                 asCurrentLists(0) = "ALL Funds"
 
-            Case eSymbolType.Indexes
+            Case enuSymbolType.enuSymbolTypeIndex
                 nNumLists = 1
                 ReDim asCurrentLists(nNumLists - 1)
                 asCurrentLists(0) = "All Indexes"
 
-            Case eSymbolType.Futures
+            Case enuSymbolType.enuSymbolTypeFuture
                 nNumLists = 2
                 ReDim asCurrentLists(nNumLists - 1)
                 asCurrentLists(0) = "Contracts"
@@ -298,7 +298,7 @@ Imports VelnoMex
 
         ' Intraday requests return -1 before any initialization, so a refused request is distinct
         ' from 0, which means no daily data was found.
-        If nPeriodicity = eBarInterval.Intraday Then
+        If nPeriodicity = enuPeriodicity.enuPeriodMinutes Then
             Return -1
         End If
 
@@ -523,16 +523,16 @@ Imports VelnoMex
             Select Case nSymbolType
                 ' Only nNumSymbols is set here; the caption, type and info arrays are left as the
                 ' caller passed them.
-                Case eSymbolType.DesignPortfolio
+                Case enuSymbolType.enuSymbolTypeComposite
                     'Make empty list
                     Exit Sub
-                Case eSymbolType.Futures
+                Case enuSymbolType.enuSymbolTypeFuture
                     ' This test runs after any leading "ALL " was stripped. "Continuous Contracts"
                     ' selects continuous contracts, and "Contracts" selects plain ones.
                     GetFutureSymbols("US", sList.ToUpper.StartsWith("CONTINUOUS"), nNumSymbols, nNumFields, asCaption, anType, avInfo)
 
                 Case Else
-                    If nSymbolType = eSymbolType.MutualFunds Then
+                    If nSymbolType = enuSymbolType.enuSymbolTypeFund Then
 
                         ' The match must sit after position 0. "Funds A-L" finds "A-L" at index 6,
                         ' but a name that starts with "A-L" falls through to the All group.

@@ -76,7 +76,7 @@ Public Class CMarketScansManager
             End Using
 
             ' LastUpdated is the file's write time, read after the symbols are loaded.
-            LastUpdated = IO.File.GetLastWriteTime(sFile)
+            LastCalculated = IO.File.GetLastWriteTime(sFile)
 
         End Sub
     End Class

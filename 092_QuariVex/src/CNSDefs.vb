@@ -23,6 +23,17 @@ Public Structure TypeSymbol
     Public nClass As enuSymbolClass
     Public bOptionable As Boolean
 
+    Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType)
+        Me.sSymbol = sSymbol
+        Me.sCountry = sCountry
+        Me.sExchange = sExchange
+        Me.nType = nType
+        sName = ""
+        sSector = ""
+        sGroup = ""
+        sSubGroup = ""
+    End Sub
+
     ''' <summary>
     ''' Same text as ToString; if the filter accepts an exception it is logged and the function
     ''' returns Nothing.

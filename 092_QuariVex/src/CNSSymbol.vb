@@ -23,6 +23,13 @@ Public Class CNSSymbol
 	Private mnSymbolType As enuSymbolType
 	Private msKey As String
 	Private mcolGroups As System.Collections.Specialized.StringCollection
+
+	Public Sub New()
+	End Sub
+
+	Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+		Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+	End Sub
 	
 	Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
 		

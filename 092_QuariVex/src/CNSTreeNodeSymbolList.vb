@@ -2,6 +2,19 @@ Imports ZenveLor
 Imports VelnoMex
 Public Class CNSTreeNodeSymbolList
     Inherits CNSTreeNodeBase
+
+    Private moSymbolList As CSymbolList
+
+    Public Sub New(ByVal oSymbolList As CSymbolList)
+        moSymbolList = oSymbolList
+    End Sub
+
+    Public ReadOnly Property SymbolList() As CSymbolList
+        Get
+            Return moSymbolList
+        End Get
+    End Property
+
     Public WriteOnly Property SetText() As String
         Set(value As String)
             Dim sNativeInfo As String = String.Empty

@@ -13,6 +13,9 @@ Imports System.Data.SqlClient
 
 Public MustInherit Class COmniDatabase
     Public Const FIELD_SEP As String = "|"
+    ''' <summary>The Operation field of a data record: the row is inserted, or updated.</summary>
+    Public Const FIELD_SEP_INS As String = "I"
+    Public Const FIELD_SEP_UPD As String = "U"
 
 
     ''' <summary>

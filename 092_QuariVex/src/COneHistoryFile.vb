@@ -44,6 +44,11 @@ Public Class COneHistoryFile
         Public dEndDate As DateTime
         Public nCorrupted As enuCorruptedData
 
+        Public Sub New(ByVal nVersion As Short, ByVal nMaxNumBars As Integer)
+            Me.nVersion = nVersion
+            Me.nMaxNumBars = nMaxNumBars
+        End Sub
+
         ''' <summary>
         ''' Reads the fields in the same order ToBinary writes them. nCorrupted arrives as a
         ''' plain Int32 and is taken as the enum without a range check.

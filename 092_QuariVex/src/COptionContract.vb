@@ -11,6 +11,27 @@ Public Class COptionContract
 	Implements IOptionContract
 
 	Private moContract As IOption
+
+	Public Sub New()
+		moContract = New COption
+	End Sub
+
+	''' <summary>
+	''' The contract of an option symbol on the underlying sUnderlyingSymbol: its side, strike and
+	''' expiration as the symbol spells them.
+	''' </summary>
+	Public Sub New(ByVal sOptionSymbol As String, ByVal sUnderlyingSymbol As String)
+		Me.New()
+		Dim bCall As Boolean, sUnderlying As String = Nothing, dExpiration As Date, fStrike As Single
+
+		moContract.Symbol = sOptionSymbol
+		moContract.UnderlyingSymbol = sUnderlyingSymbol
+		If modOptionsUtils.ParseOptionSymbol(sOptionSymbol, bCall, sUnderlying, dExpiration, fStrike) Then
+			moContract.Call = bCall
+			moContract.ExpirationDate = dExpiration
+			moContract.StrikePrice = fStrike
+		End If
+	End Sub
 	Private mfBid As Single
 	Private mfAsk As Single
 	Private mfOpen As Single

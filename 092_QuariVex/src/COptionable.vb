@@ -24,6 +24,18 @@ Public Class COptionable
    Private mbSupportOptions As Boolean
    Private mbHasWeeklyOptions As Boolean
 
+   Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String)
+      msSymbol = sSymbol
+      msCountry = sCountry
+      msExchange = sExchange
+      moCallChain = New SortedList(Of String, IOptionContract)
+      moPutChain = New SortedList(Of String, IOptionContract)
+      moHistCallChain = New SortedList(Of String, IOptionContract)
+      moHistPutChain = New SortedList(Of String, IOptionContract)
+      mcolContracts = New Dictionary(Of String, IOptionContract)
+      mnSortField = IOptionable.enuSortingField.[Default]
+   End Sub
+
    ''' <summary>
    ''' Must stay sorted by ascending date, because every lookup binary-searches it by date. Between
    ''' BeginAddHistory and EndAddHistory, the slots past mnNumRecords hold default records.

@@ -20,6 +20,7 @@ Imports VTVBA110
 
     Friend moSymbols As DataTable 'the containter in the future we'll replace the datatable with a collection or something better.
     Private msListName As String 'the name of the list
+    Private msProfile As String 'the profile the list belongs to
     Private msListID As String ' the list's unique id assigned
     Private msFolderID As String 'the folder that the list belongs to
     Private msParentListID As String 'the parent list (used only for cloned lists to keep track of the original list id)
@@ -73,6 +74,33 @@ Imports VTVBA110
     Private mbDynamicScanList As Boolean  'Indicate that that this list is from a Dynamic Script
 
     Private moStaticSymbols As HashSet(Of String)
+
+    ''' <summary>
+    ''' A new list starts empty, daily, with no rules, start lists or static symbols.
+    ''' </summary>
+    Public Sub New()
+        Me.New("", "")
+    End Sub
+
+    Public Sub New(ByVal sListName As String)
+        Me.New(sListName, "")
+    End Sub
+
+    Public Sub New(ByVal sListName As String, ByVal sFolderID As String)
+        msListName = sListName
+        msFolderID = sFolderID
+        msDescription = sListName
+        msProfile = String.Empty
+        msListID = String.Empty
+        msParentListID = String.Empty
+        msScript = String.Empty
+        msSQLText = String.Empty
+        msTemplate = String.Empty
+        mnPeriodicity = enuPeriodicity.enuPeriodDaily
+        mnCompression = 1
+        maoStartListsInfo = New List(Of CStartListInfo)
+        moStaticSymbols = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    End Sub
 
     Public Property VTGroupName As String
         Get
@@ -1349,7 +1377,7 @@ Imports VTVBA110
                 Dim oCustomGroupManager As New CCustomGroupManager
                 ' The file path is AppPath\My Symbols\ plus SymbolToFile of the list name, so
                 ' renaming the list changes which file is read.
-                oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & SymbolToFile(msListName))
+                oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & CFileDatabase.SymbolToFile(msListName))
                 ' Capacity starts at 101 slots (0 to 100) and grows by 100 when full; the 102nd
                 ' symbol resizes the array to 202 slots.
                 ReDim atSymbols(100)
@@ -1452,7 +1480,7 @@ Imports VTVBA110
                 Dim nCount As Integer
                 Dim oGroup As CCustomGroup
                 Dim oCustomGroupManager As New CCustomGroupManager
-                oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & SymbolToFile(msListName))
+                oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & CFileDatabase.SymbolToFile(msListName))
                 ReDim atTSymbols(100)
                 nNumSymbols = 0
 
@@ -1786,7 +1814,7 @@ Imports VTVBA110
             If Not Me.IsStatic Then Exit Sub
 
             Dim oCustomGroupManager As New CCustomGroupManager
-            oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & SymbolToFile(ListName))
+            oCustomGroupManager.Initialize(VelnoMex.modAppUtils.AppPath & "\My Symbols\" & CFileDatabase.SymbolToFile(ListName))
             ' All existing groups are removed first, so the file ends up holding exactly the given
             ' symbols.
             oCustomGroupManager.RemoveAllGroups(False)

@@ -32,6 +32,15 @@ Public Class CSymbolListFolder
     ''' </summary>
     Private moSymbolLists As CSymbolListCollection
 
+    Public Sub New()
+        Me.New("")
+    End Sub
+
+    Public Sub New(ByVal sFolderName As String)
+        msFolderName = sFolderName
+        msFolderID = String.Empty
+    End Sub
+
 
     Public Property FolderName() As String
         Get

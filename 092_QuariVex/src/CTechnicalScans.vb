@@ -37,6 +37,10 @@ Public Class CTechnicalScans
     Private moDP As ZenveLor.COTDPBase
 #End Region
 
+    Public Sub New(ByVal nSymbolType As ZenveLor.enuSymbolType)
+        mnSymbolType = nSymbolType
+    End Sub
+
 #Region "Public Methods"
     Public Sub Initialize(ByVal bLoadCacheFile As Boolean)
 

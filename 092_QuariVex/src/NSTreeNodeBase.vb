@@ -41,6 +41,10 @@ Public Class CNSTreeNodeFolder
 	
 	Private moFolder As CSymbolListFolder
 	
+	Public Sub New(ByVal oFolder As CSymbolListFolder)
+		moFolder = oFolder
+	End Sub
+
 	Public ReadOnly Property Folder() As CSymbolListFolder
 		Get
 			

@@ -427,7 +427,7 @@ Partial Public Class ctlOmniScansV2
                     End Select
 
                     'add the list to the tree under the node passed in above.
-                    oListNode = AddTreeNode_List(oFolderTreeNode.Nodes, oNewList, enuFolderOrMarker.MARKER_PROMPT, nCheckState)
+                    oListNode = AddTreeNode_List(oFolderTreeNode.Nodes, oNewList, enuIconIndex.enuLIST, nCheckState)
 
                     'Raise an event if we're raising events.
                     RaiseEvent ListAdded(oNewList.ListID)
@@ -584,7 +584,7 @@ Partial Public Class ctlOmniScansV2
                         Dim oListNode As CNSTreeNodeSymbolList
 
                         'Create the node.
-                        oListNode = AddTreeNode_List(oFolderTreeNode.Nodes, oTempList, enuFolderOrMarker.MARKER_PROMPT, enuCheckBoxState.enuChecked)
+                        oListNode = AddTreeNode_List(oFolderTreeNode.Nodes, oTempList, enuIconIndex.enuLIST, enuCheckBoxState.enuChecked)
 
                         'Raise an event if we're raising events.
                         RaiseEvent ListAdded(oTempList.ListID)  ' Presentation data needed for node text

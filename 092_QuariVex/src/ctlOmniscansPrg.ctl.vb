@@ -202,13 +202,13 @@ End With
         'This function saves the scan sort values
         On Error GoTo SaveScanSortValuesErr
 
-        If oList.DBID = -1 Then
+        If CInt(Val(oList.ListID)) = -1 Then
             Exit Sub
         End If
 
         Exit Sub
 SaveScanSortValuesErr:
-        NSErrHandler2(Err, "SaveScanSortValues", mModuleName, sGENERAL_ERROR, True)
+        LogError(Err.GetException(), Err.Number, Err.Description, True)
         Exit Sub
 
     End Sub

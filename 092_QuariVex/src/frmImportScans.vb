@@ -8,7 +8,8 @@ Partial Public Class frmImportScans
     Inherits frmBase
 
     Private WithEvents moCtlTreeView As ctlNSTreeview
-    Private moLists As ArrayList
+    Private moLists As New ArrayList
+    Private maoLists() As CSymbolList
     Private mbShow As Boolean
 
     Public Event ImportLists()
@@ -297,7 +298,7 @@ Partial Public Class frmImportScans
 
                         If StrComp(oSymbolNode.SymbolList.ListName, sListName, CompareMethod.Text) = 0 Then
                             oSymbolNode.CheckBoxState = enuCheckBoxState.enuUnchecked
-                            moCtlTreeView.SetTreeNodeState(oSymbolNode, enuTriState.Unchecked)
+                            moCtlTreeView.SetTreeNodeState(oSymbolNode, enuCheckBoxState.enuUnchecked)
                             ' Unchecking may already have removed the list through
                             ' CheckBoxStateChange; ArrayList.Remove ignores an item that is
                             ' absent.

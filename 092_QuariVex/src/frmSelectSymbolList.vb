@@ -15,6 +15,8 @@ Partial Public Class frmSelectSymbolList
     Private masClearedStartLists As ArrayList
     Private masAllNames As ArrayList
     Private msDefaultFolder As String
+    Private moSelectedLists() As CSymbolList
+    Private moCurrentList As CSymbolList
 
 #Region "Properties"
     Public ReadOnly Property SelectedLists() As CSymbolList()

@@ -75,6 +75,17 @@ Public Module modPrilaVikMain
   Friend goSignalWatch As IOTSignalWatch
 #End Region
 
+  Friend Const gsNEWLINE As String = vbCrLf
+  Friend Const gsNEWLINE2 As String = vbCrLf & vbCrLf
+  Friend Const gsBACKSLASH As String = "\"
+
+  ''' <summary>
+  ''' Starts a new line in an XML file and indents it by nLevel tabs.
+  ''' </summary>
+  Friend Sub XMLNewLine(ByVal oWriter As System.Xml.XmlTextWriter, ByVal nLevel As Integer)
+    oWriter.WriteWhitespace(vbCrLf & New String(vbTab(0), nLevel))
+  End Sub
+
 
 End Module
 

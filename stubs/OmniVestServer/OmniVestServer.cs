@@ -5,6 +5,8 @@
 // answers the server's version and the lowest client version it takes (11.3.36.0, or the one given
 // at the start); a login without a user name is refused; a named user gets a customer number and
 // one empty trading account of its name. It holds no orders or positions and publishes nothing.
+// A refusal comes back as a fault, not inside a result (Mono cannot write a FaultException
+// there), and with its text (which Mono sends only with IncludeExceptionDetailInFaults).
 using System;
 using System.Collections.Generic;
 using System.ServiceModel;
@@ -33,7 +35,7 @@ namespace OmniVestServerStandIn
         [OperationContract] bool Disconnect();
     }
 
-    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
+    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple, IncludeExceptionDetailInFaults = true)]
     public sealed class OmniVestService : IOmniVestService, IOmniVestPublisherService
     {
         const string SERVER_VERSION = "11.3.36.0";
@@ -61,7 +63,7 @@ namespace OmniVestServerStandIn
         {
             string sUser = VelnoMex.modCommGlobal.DecryptTripleDES(anSelvaTo);
             if (sUser.Length == 0)
-                return new LoginResult { Succeeded = false, Exception = new FaultException("Invalid user name or password.") };
+                throw new FaultException("Invalid user name or password.");
             int nCustomer;
             lock (moCustomers)
                 if (!moCustomers.TryGetValue(sUser, out nCustomer))

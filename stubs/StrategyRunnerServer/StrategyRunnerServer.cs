@@ -7,6 +7,8 @@
 // XML; finalizing it adds the strategy to the account and tells the client (StrategyAdded),
 // cancelling drops it. A strategy's data is its stored StrategyInfo. It runs no strategy and
 // publishes no signals.
+// A refusal comes back as a fault, not inside a result (Mono cannot write a FaultException
+// there), and with its text (which Mono sends only with IncludeExceptionDetailInFaults).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -44,7 +46,7 @@ namespace StrategyRunnerServerStandIn
         public Dictionary<int, KeyValuePair<StrategyInfo, string>> Pending = new Dictionary<int, KeyValuePair<StrategyInfo, string>>();
     }
 
-    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
+    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple, IncludeExceptionDetailInFaults = true)]
     public sealed class StrategyRunnerService : IStrategyRunnerService
     {
         readonly object moLock = new object();
@@ -81,7 +83,7 @@ namespace StrategyRunnerServerStandIn
         {
             string sUser = VelnoMex.modCommGlobal.DecryptTripleDES(anDalrizaID);
             if (sUser.Length == 0)
-                return new LoginResult { Succeeded = false, Exception = new FaultException("Invalid user name or password.") };
+                throw new FaultException("Invalid user name or password.");
             lock (moLock)
             {
                 Customer oCustomer;
@@ -125,10 +127,10 @@ namespace StrategyRunnerServerStandIn
             lock (moLock)
             {
                 if (oCustomer.UploadedZip == null)
-                    return new StrategyRunnerResult(false, new FaultException("No strategy files were uploaded."));
+                    throw new FaultException("No strategy files were uploaded.");
                 var oStrategy = new StrategyInfo(xmlStrategyInfo);
                 if (string.IsNullOrEmpty(oStrategy.Name) || oStrategy.Name == "N/A")
-                    return new StrategyRunnerResult(false, new FaultException("The strategy has no name."));
+                    throw new FaultException("The strategy has no name.");
                 oStrategy.Id = ++mnLastStrategyId;
                 oStrategy.LastPublished = DateTime.UtcNow;
                 oCustomer.Pending[oStrategy.Id] = new KeyValuePair<StrategyInfo, string>(oStrategy, oCustomer.UploadedZip);
@@ -144,7 +146,7 @@ namespace StrategyRunnerServerStandIn
             lock (moLock)
             {
                 if (!oCustomer.Pending.TryGetValue(strategyId, out oPending))
-                    return new StrategyRunnerResult(false, new FaultException("No uploaded strategy " + strategyId + "."));
+                    throw new FaultException("No uploaded strategy " + strategyId + ".");
                 oCustomer.Pending.Remove(strategyId);
                 if (cancel)
                 {
@@ -165,7 +167,7 @@ namespace StrategyRunnerServerStandIn
             {
                 StrategyInfo oStrategy = Find(strategyId);
                 if (oStrategy == null)
-                    return new StrategyDataResult(false, new FaultException("No strategy " + strategyId + "."));
+                    throw new FaultException("No strategy " + strategyId + ".");
                 if (subscribeToUpdates && !oCustomer.Subscribed.Contains(strategyId))
                     oCustomer.Subscribed.Add(strategyId);
                 return new StrategyDataResult(true, null) { Strategy = oStrategy, NoData = oStrategy.LastPublished <= lastUpdated };
@@ -179,7 +181,7 @@ namespace StrategyRunnerServerStandIn
             {
                 int nUnknown = strategies.FirstOrDefault(n => Find(n) == null);
                 if (nUnknown != 0)
-                    return new StrategyRunnerResult(false, new FaultException("No strategy " + nUnknown + "."));
+                    throw new FaultException("No strategy " + nUnknown + ".");
                 oCustomer.Subscribed.AddRange(strategies.Except(oCustomer.Subscribed).ToList());
                 return new StrategyRunnerResult(true, null);
             }

@@ -6,6 +6,8 @@
 // and start date given; starting a name that another instructor runs is refused. A student joins
 // by the session's id or name and gets the address of the session's data; the instructor's trading
 // date and the session's stop are passed on to its students. It trades nothing.
+// A refusal comes back as a fault, not inside a result (Mono cannot write a FaultException
+// there), and with its text (which Mono sends only with IncludeExceptionDetailInFaults).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -38,7 +40,7 @@ namespace TradingSimulatorServerStandIn
         public List<ITradingSimulatorServiceCallback> Students = new List<ITradingSimulatorServiceCallback>();
     }
 
-    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple)]
+    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Multiple, IncludeExceptionDetailInFaults = true)]
     public sealed class TradingSimulatorService : ITradingSimulatorStandIn
     {
         readonly object moLock = new object();
@@ -79,7 +81,7 @@ namespace TradingSimulatorServerStandIn
         {
             string sUser = VelnoMex.modCommGlobal.DecryptTripleDES(anDalrizaID);
             if (sUser.Length == 0)
-                return new LoginResult(false, new FaultException("Invalid user name or password."));
+                throw new FaultException("Invalid user name or password.");
             lock (moLock)
             {
                 int nCustomer;
@@ -97,10 +99,10 @@ namespace TradingSimulatorServerStandIn
             {
                 string sData;
                 if (!moUploads.TryGetValue(nCustomer, out sData))
-                    return new StartSessionResult(false, new FaultException("No trading session data was uploaded."));
+                    throw new FaultException("No trading session data was uploaded.");
                 Session oSession = moSessions.FirstOrDefault(o => string.Equals(o.Name, sessionName, StringComparison.OrdinalIgnoreCase));
                 if (oSession != null && oSession.Instructor != nCustomer)
-                    return new StartSessionResult(false, new FaultException("Another instructor has started the session " + sessionName + "."));
+                    throw new FaultException("Another instructor has started the session " + sessionName + ".");
                 moSessions.Remove(oSession);
                 oSession = new Session
                 {
@@ -121,7 +123,7 @@ namespace TradingSimulatorServerStandIn
             {
                 oSession = moSessions.FirstOrDefault(o => o.Instructor == nCustomer && string.Equals(o.Name, sessionName, StringComparison.OrdinalIgnoreCase));
                 if (oSession == null)
-                    return new TradingSimulatorResult(false, new FaultException("No session " + sessionName + " of yours is running."));
+                    throw new FaultException("No session " + sessionName + " of yours is running.");
                 moSessions.Remove(oSession);
             }
             Tell(oSession, o => o.TradingSessionStopped(oSession.Name));
@@ -130,12 +132,12 @@ namespace TradingSimulatorServerStandIn
 
         public TradingSessionResult SubscribeToTradingSession(string sessionId, string eliteAccountName, bool createEliteAccount)
         {
-            Customer.ToString();
+            _ = Customer;
             lock (moLock)
             {
                 Session oSession = moSessions.FirstOrDefault(o => o.Id == sessionId || string.Equals(o.Name, sessionId, StringComparison.OrdinalIgnoreCase));
                 if (oSession == null)
-                    return new TradingSessionResult(false, new FaultException("No trading session " + sessionId + " has been started."));
+                    throw new FaultException("No trading session " + sessionId + " has been started.");
                 oSession.Students.Add(OperationContext.Current.GetCallbackChannel<ITradingSimulatorServiceCallback>());
                 return new TradingSessionResult(true, null)
                 {
@@ -155,7 +157,7 @@ namespace TradingSimulatorServerStandIn
             {
                 oSession = moSessions.FirstOrDefault(o => o.Instructor == nCustomer);
                 if (oSession == null)
-                    return new TradingSimulatorResult(false, new FaultException("No session of yours is running."));
+                    throw new FaultException("No session of yours is running.");
                 oSession.TradingDate = tradingDate;
             }
             Tell(oSession, o => o.SetTradingDate(tradingDate));

@@ -27,6 +27,7 @@ Public Class RTFeedTests
     Private ReadOnly mcolFields As New Dictionary(Of Integer, List(Of Dictionary(Of enuField, Object)))
     ''' <summary>The bars the subscriber got, by symbol handle.</summary>
     Private ReadOnly mcolBars As New Dictionary(Of Integer, Object())
+    Private ReadOnly mcolSymbolErrors As New Dictionary(Of Integer, enuErrorCode)
 
     Public Sub New()
         msDir = Path.Combine(Path.GetTempPath(), "rtfeed-" & Guid.NewGuid().ToString("N"))
@@ -36,7 +37,7 @@ Public Class RTFeedTests
         File.Copy(Path.Combine(sOut, "Database", "ExchangeInfo.otd"), Path.Combine(msDir, "Database", "ExchangeInfo.otd"))
         File.Copy(Path.Combine(sOut, "Dlls", "Vendors.otd"), Path.Combine(msDir, "Dlls", "Vendors.otd"))
         File.WriteAllText(Path.Combine(msDir, "OTWebService.xml"),
-            "<OTWebService />")
+            "<OTWebService><Setting Name=""SS1"" Value=""127.0.0.1"" /><Setting Name=""BD1"" Value=""127.0.0.1"" /></OTWebService>")
         moService = New OTWebServiceStandIn.OTWebServiceHost(0, Path.Combine(msDir, "OTWebService.xml"))
         File.WriteAllText(Path.Combine(msDir, "Database", "VTWeb.INI"), "[URLs]" & vbCrLf & "OTWebService=" & moService.Url & vbCrLf)
 
@@ -93,6 +94,9 @@ Public Class RTFeedTests
                 End Function)
 
         Assert.False(mbOffUIThread)
+        Dim sAPIVersion As String = "", sStreamServer As String = "", sHistoryServer As String = "", sCompositeServer As String = ""
+        moManager.GetSessionInfo(sAPIVersion, sStreamServer, sHistoryServer, sCompositeServer)
+        Assert.Equal({"127.0.0.1", "127.0.0.1"}, {sStreamServer, sHistoryServer})
         Assert.Equal(0.02, CDbl(oQuote(enuField.enuFieldAsk)) - CDbl(oQuote(enuField.enuFieldBid)), 6)
         Assert.Equal(0, CInt(oQuote(enuField.enuFieldBidSize)) Mod 100)
         ' The made price keeps within a tenth of the symbol's base (150).
@@ -122,6 +126,17 @@ Public Class RTFeedTests
             Assert.InRange(afClose(i), 360.0F, 440.0F)
             Assert.True(afLow(i) <= Math.Min(afOpen(i), afClose(i)) AndAlso afHigh(i) >= Math.Max(afOpen(i), afClose(i)))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub SymbolTheServersDoNotCarryFails()
+        Dim nHandle As Integer = moManager.OpenSymbol("ZZZZ", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, False)
+        Assert.True(moManager.RequestData(nHandle, Today.AddDays(-10), Today, 0, enuPeriodicity.enuPeriodDaily, 1, 1, False))
+        WaitFor(Function() mcolSymbolErrors.ContainsKey(nHandle) AndAlso mcolBars.ContainsKey(nHandle))
+
+        Assert.Equal(enuErrorCode.enuErrorInvalidSymbol, mcolSymbolErrors(nHandle))
+        ' The history request ends, with no bars.
+        Assert.Equal(0, CInt(mcolBars(nHandle)(0)))
     End Sub
 
 #Region "IRTManagerEvents"
@@ -158,6 +173,8 @@ Public Class RTFeedTests
     End Sub
 
     Public Sub OnSymbolError(lSymbolHandle As Integer, nErrCode As enuErrorCode) Implements IRTManagerEvents.OnSymbolError
+        OnEvent()
+        mcolSymbolErrors(lSymbolHandle) = nErrCode
     End Sub
 
     Public Sub OnStatusMessage(sMessage As String) Implements IRTManagerEvents.OnStatusMessage

@@ -33,9 +33,19 @@ Public NotInheritable Class ProgramFolder
         Dim oBusy As New VelnoMex.CBusy
         Call New ZenveLor.CBaseLib().InitError(Dir, "ServiceClients.log", oBusy, oBusy)
         moGateway.Start(nGatewayPort, Array.ConvertAll(CGatewayServer.PortKeys, Function(sKey) FreePort()))
+        ' The socket framework opens its listeners on threads of its own: wait until the port answers.
+        For nTry As Integer = 1 To 100
+            Try
+                Using oClient As New TcpClient("127.0.0.1", nGatewayPort)
+                End Using
+                Exit For
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
     End Sub
 
-    ''' <summary>Lets the window messages that the clients post to their thread (callbacks, events) run until bDone.</summary>
+    ''' <summary>Lets the window messages that a client posts to its thread (the server's callbacks) run until bDone.</summary>
     Public Shared Function PumpUntil(ByVal bDone As Func(Of Boolean)) As Boolean
         Dim dEnd As Date = Now.AddSeconds(30)
         Do Until bDone()
@@ -50,4 +60,30 @@ Public NotInheritable Class ProgramFolder
         moGateway.Stop()
     End Sub
 
+End Class
+
+''' <summary>
+''' A server's stand-in, run as its own program for a test class (Mono's WCF listener can fail on a
+''' thread of its own after it is closed, which would end the process that hosts it), with its
+''' port, its upload port and its upload folder on the command line.
+''' </summary>
+Public MustInherit Class StandInServer
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer = ProgramFolder.FreePort()
+    Public ReadOnly DataPort As Integer = ProgramFolder.FreePort()
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "standin-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly moProcess As Process
+
+    Protected Sub New(ByVal sProgram As String)
+        moProcess = Process.Start(New ProcessStartInfo("mono", ControlChars.Quote & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sProgram) & ControlChars.Quote & " " & Arguments()) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        moProcess.StandardOutput.ReadLine()
+    End Sub
+
+    Protected MustOverride Function Arguments() As String
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moProcess.Kill()
+        moProcess.WaitForExit()
+    End Sub
 End Class

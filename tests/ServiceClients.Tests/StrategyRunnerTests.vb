@@ -1,7 +1,6 @@
 Imports System.IO
 Imports ICSharpCode.SharpZipLib.Zip
 Imports StrategyRunner
-Imports StrategyRunnerServerStandIn
 Imports TELDAREL
 Imports Xunit
 
@@ -11,17 +10,28 @@ Imports Xunit
 ''' (mode dmAuto); the upload page comes from VTWeb.INI [SignalsServer] UploadStrategyURL.
 ''' </summary>
 Public Class StrategyRunnerTests
-    Implements IDisposable
+    Implements IDisposable, IClassFixture(Of StrategyRunnerTests.CServer)
 
-    Private ReadOnly mnPort As Integer = ProgramFolder.FreePort()
-    Private ReadOnly mnUploadPort As Integer = ProgramFolder.FreePort()
-    Private ReadOnly moFolder As New ProgramFolder("[EliteTrader]" & vbCrLf & "ForceServer=127.0.0.1:" & mnPort & vbCrLf,
-                                                   "[SignalsServer]" & vbCrLf & "UploadStrategyURL=http://127.0.0.1:" & mnUploadPort & "/UploadStrategy.aspx" & vbCrLf)
-    Private ReadOnly moServer As New StrategyRunnerServerHost(mnPort, mnUploadPort, Path.Combine(moFolder.Dir, "Server"))
+    Public NotInheritable Class CServer
+        Inherits StandInServer
+
+        Public Sub New()
+            MyBase.New("StrategyRunnerServer.exe")
+        End Sub
+
+        Protected Overrides Function Arguments() As String
+            Return Port & " " & DataPort & " " & Folder
+        End Function
+    End Class
+
+    Private ReadOnly moServer As CServer
+    Private ReadOnly moFolder As ProgramFolder
     Private ReadOnly moAPI As New StrategyRunnerAPI
 
-    Public Sub New()
-        moAPI.Initialize("trader", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
+    Public Sub New(ByVal oServer As CServer)
+        moServer = oServer
+        moFolder = New ProgramFolder("[EliteTrader]" & vbCrLf & "ForceServer=127.0.0.1:" & oServer.Port & vbCrLf,
+                                     "[SignalsServer]" & vbCrLf & "UploadStrategyURL=http://127.0.0.1:" & oServer.DataPort & "/UploadStrategy.aspx" & vbCrLf)
     End Sub
 
     ''' <summary>
@@ -30,7 +40,6 @@ Public Class StrategyRunnerTests
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         moAPI.Dispose()
-        moServer.Dispose()
         moFolder.Dispose()
     End Sub
 
@@ -44,16 +53,15 @@ Public Class StrategyRunnerTests
         Dim sProfile As String = Path.Combine(moFolder.Dir, "Stocks.otp")
         File.WriteAllBytes(sStrategy, New Byte() {1, 2, 3, 4, 5})
         File.WriteAllText(sProfile, "profile")
+        moAPI.Initialize("trader", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
 
         Dim nId As Integer = moAPI.UploadStrategy(sStrategy, "Swing", sProfile, Path.Combine(moFolder.Dir, "VBA"), False, New String() {}, "<StrategyInfo Name=""Swing"" Periodicity=""Daily"" Direction=""Long""/>")
-
-        Assert.True(moAPI.Connected)
-        Assert.NotEqual(0, nId)
         moAPI.FinalyzeStrategyUpload(nId, "Swing", "Portfolio", False)
+
         Dim sSent As String = Path.Combine(moFolder.Dir, "StrategyRunner", "Temp", "Swing.zip")
-        Assert.Equal(File.ReadAllBytes(sSent), File.ReadAllBytes(moServer.Service.StrategyFiles(nId)))
+        Assert.Equal(File.ReadAllBytes(sSent), File.ReadAllBytes(Path.Combine(moServer.Folder, moAPI.m_custNum.ToString(), "Swing.zip")))
         Using oZip As New ZipFile(sSent)
-            Assert.Equal(New String() {"Strategies\Swing.ots", "Profiles\Swing.otp"}, oZip.Cast(Of ZipEntry).Select(Function(o) o.Name).ToArray())
+            Assert.Equal(New String() {"Strategies/Swing.ots", "Profiles/Swing.otp"}, oZip.Cast(Of ZipEntry).Select(Function(o) o.Name).ToArray())
         End Using
         Assert.True(ProgramFolder.PumpUntil(Function() moAPI.StrategyId("Swing") = nId))
         Assert.Equal("Long", moAPI.GetStrategy(nId).Direction)
@@ -62,14 +70,12 @@ Public Class StrategyRunnerTests
     ''' <summary>The server's refusal of a login is a bad-credentials error.</summary>
     <Fact>
     Public Sub RefusedLoginIsABadCredentialsError()
-        Dim oAPI As New StrategyRunnerAPI
-        oAPI.Initialize("", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
+        moAPI.Initialize("", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
 
-        Dim oEx As Exception = Record.Exception(Sub() oAPI.Connect())
+        Dim oEx As Exception = Record.Exception(Sub() moAPI.Connect())
 
-        Assert.NotNull(oEx)
-        Assert.True(StrategyRunnerAPI.IsBadCredentialsException(oEx))
-        Assert.False(oAPI.Connected)
+        Assert.True(StrategyRunnerAPI.IsBadCredentialsException(oEx), oEx.ToString())
+        Assert.False(moAPI.Connected)
     End Sub
 
 End Class

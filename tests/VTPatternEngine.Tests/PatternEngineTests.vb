@@ -89,9 +89,10 @@ Public Class PatternEngineTests
     End Sub
 
     ''' <summary>
-    ''' A long trade from the close of bar 1 (10) to the close of bar 4 (12) earns 20%, and its worst
+    ''' A long trade from the close of bar 1 (10) to the close of bar 4 (12) earns 20%, over three
+    ''' bars of the exchange's 260 trading days a year an APR of 20 * 260 / 3, and its worst
     ''' drawdown is the low of 9 at bar 2, 10% under the entry; a short trade over the same bars
-    ''' loses 20%, and its worst drawdown is the high of 12.5 at bar 4, 25% over the entry.
+    ''' loses as much, and its worst drawdown is the high of 12.5 at bar 4, 25% over the entry.
     ''' </summary>
     <Fact>
     Public Sub ProfitStatisticsOfATrade()
@@ -102,10 +103,11 @@ Public Class PatternEngineTests
         Dim tShort As New CPatternManager.TypePatternExitData With {.nEntryRec = 1, .nExitRec = 4}
         tShort.CalculateProfitStats(10, 12, 1, 4, oDP, modSignals.enuSigSign.enuShort)
 
-        Console.WriteLine("{0} {1} {2} / {3} {4} {5}", tLong.fProfit, tLong.fAPR, tLong.fWDD, tShort.fProfit, tShort.fAPR, tShort.fWDD)
         Assert.Equal(20, tLong.fProfit, 3)
+        Assert.Equal(1733.33, tLong.fAPR, 2)
         Assert.Equal(10, tLong.fWDD, 3)
         Assert.Equal(-20, tShort.fProfit, 3)
+        Assert.Equal(-1733.33, tShort.fAPR, 2)
         Assert.Equal(25, tShort.fWDD, 3)
         Assert.Equal("", ErrorLog())
     End Sub

@@ -17,11 +17,12 @@ namespace VTRTManager110
         /// </summary>
         public static object COMCreateObject(string sProgID)
         {
-            // GetTypeFromProgID returns null when the ProgID is not registered, so that case is
-            // reported by name instead of failing inside CreateInstance.
-            Type nType = Type.GetTypeFromProgID(sProgID);
-            if (nType != null)
-                return Activator.CreateInstance(nType);
+            // The program's COM class finder (the registry, else a class of the program with that
+            // ProgID; Mono has no unmanaged activation) returns null when the ProgID is not
+            // registered, so that case is reported by name.
+            object oObject = VelnoMex.modTypeLibUtils.SafeCreateObject(sProgID);
+            if (oObject != null)
+                return oObject;
             else
                 throw new ApplicationException("Can't create the COM object for " + sProgID);
         }

@@ -1,0 +1,20 @@
+Option Strict Off
+Option Explicit On
+
+Imports ZenveLor
+Imports VelnoMex
+
+''' <summary>
+''' The analysis server's collections: one CAnalyze per symbol key and the subscribers to its
+''' notifications.
+''' </summary>
+Partial Public Class CAnalyzeServer
+
+    Private mcolAnalysis As New SortedList(Of String, CAnalyze)(StringComparer.CurrentCultureIgnoreCase)
+    Private moSymbolObject As CSymbol
+
+    Public Sub New()
+        mcolNotify = New SortedList(Of String, INSAnalyzeNotify)
+    End Sub
+
+End Class
