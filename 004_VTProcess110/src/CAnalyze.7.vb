@@ -422,7 +422,7 @@ Partial Public Class CAnalyze
                     End If
 
                     'This if block makes the signals disappear after the last arrow
-                    If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.erl_PatternVisibilityAtRightEdge And goPatternMgr.RightEdge <= oDP.NumRec Then
+                    If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge And goPatternMgr.RightEdge <= oDP.NumRec Then
                         ' First record of the right-edge window. With nSigRec 199 and RightEdge
                         ' 20, nStart is 180, and patterns whose final date is earlier than that
                         ' bar's date are hidden.

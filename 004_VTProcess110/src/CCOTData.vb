@@ -21,6 +21,22 @@ Public Class CCOTData
     ''' Add and Reload open and close it around each use.
     ''' </summary>
     Private mbLeaveDBOpen As Boolean
+
+    ''' <summary>
+    ''' Opens the COT database at sPath, creating it (with its Symbols table; each commodity's
+    ''' reports are a table named after it) when the program folder has none yet.
+    ''' </summary>
+    Public Sub New(ByVal sPath As String, ByVal bLeaveDBOpen As Boolean)
+        moCommodityData = New SortedList
+        mbLeaveDBOpen = bLeaveDBOpen
+        If Not IO.File.Exists(sPath) Then
+            Dim oDB As DAO.Database = VelnoMex.modUtility.goDBEngine().CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+            oDB.Execute("CREATE TABLE Symbols (OTSymbol TEXT(50) NOT NULL PRIMARY KEY, Exchange TEXT(50), COTID TEXT(255))")
+            oDB.Close()
+        End If
+        moCOTConn = New VelnoMex.CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sPath)
+        If mbLeaveDBOpen Then moCOTConn.Open()
+    End Sub
     
     'DESTRUCTOR '
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -75,7 +75,7 @@ Public Class CDPMgr
     End Function
 
     Private Function IOTDPMgr_GetTradePeriod(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) As ZenveLor.INSTradePeriodPC Implements ZenveLor.IOTDPMgr.GetTradePeriod
-        Return goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, ZenveLor.enuNSTimeZone.enuTZInvalid, Nothing)
+        Return goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, ZenveLor.enuNSTimeZone.enuTZSystem, Nothing)
     End Function
 
     Private Function IOTDPMgr_CreateDP(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal oPeriod As ZenveLor.IPeriod) As ZenveLor.IOTDP Implements ZenveLor.IOTDPMgr.CreateDP
@@ -103,8 +103,8 @@ Public Class CDPMgr
             ' relies on the block above having set oSymbol for these two types.
             If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex Or _
                nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
-                oCOT = goCOTData(oSymbol.Commodity, True)
-                oSeas = goSeasonality(oSymbol.Commodity, True)
+                oCOT = goCOTData.Item(oSymbol.Commodity, True)
+                oSeas = goSeasonality.Item(oSymbol.Commodity, True)
             Else
                 oCOT = Nothing
                 oSeas = Nothing
@@ -118,7 +118,7 @@ Public Class CDPMgr
         oDPConcrete = New VTVotingEngine110.CDP()
         ' The trade period is keyed on the period's base periodicity and base compression, in the
         ' default time zone.
-        oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, oPeriod.BasePeriodicity, oPeriod.BaseCompression, ZenveLor.enuNSTimeZone.enuTZInvalid, Nothing)
+        oTradePeriod = modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, oPeriod.BasePeriodicity, oPeriod.BaseCompression, ZenveLor.enuNSTimeZone.enuTZSystem, Nothing)
         oDPConcrete.Initialize(sSymbol, sCountry, sExchange, nSymbolType, dTickSize, oPeriod, oTradePeriod, Me, oCOT, oSeas)
 
         oDP = oDPConcrete

@@ -471,7 +471,7 @@ Partial Public Class CDataServer
     ''' For All, the provider state alone is not enough: mbRequestsAllowed must also be set.
     ''' OnConnect sets it, and OnDisconnect and CloseConnection clear it.
     ''' </summary>
-    Public ReadOnly Property RTConnected(nType As enuService) As Boolean
+    Public ReadOnly Property RTConnected(Optional nType As enuService = enuService.enuServiceAll) As Boolean
         Get
             Dim sProcess As String = String.Empty
             Try
@@ -2387,7 +2387,8 @@ Partial Public Class CDataServer
     ''' </summary>
     Private Function EMail(sSubject As String, sBody As String, bForce As Boolean) As Boolean
         If bForce OrElse CIni.LoadStringBooleanFromIni(modAppUtils.AppPath & "\DEBUG.INI", "RTTracing", "Email", False) Then
-            Return EMail("mail.vendor.example", "", "", "rttrace@vendor.example", "rttrace@vendor.example", sSubject, sBody, False, True)
+            ' The mail server is a setting ([RTTracing] SmtpHost of DEBUG.INI), this machine unless set.
+            Return EMail(CIni.LoadStringFromIni(modAppUtils.AppPath & "\DEBUG.INI", "RTTracing", "SmtpHost", "127.0.0.1"), "", "", "rttrace@vendor.example", "rttrace@vendor.example", sSubject, sBody, False, True)
         End If
         If CIni.LoadStringBooleanFromIni(modAppUtils.AppPath & "\DEBUG.INI", "RTTracing", "LogEmails", True) Then
             Log("Email - " & sSubject & vbNewLine & sBody)

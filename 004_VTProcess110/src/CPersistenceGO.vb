@@ -50,6 +50,14 @@ Private mlPosition As Integer     '...local position pointer to current byte in 
 
 Private msAreaId As String        '...SINGLE! Embedded graphic objects can only have ONE areaid
 
+    ''' <summary>
+    ''' A new object starts as the empty container Reset makes, which AddSBlob2BBlob and AppendBlob
+    ''' append to.
+    ''' </summary>
+    Public Sub New()
+        Reset()
+    End Sub
+
 'end variables to store BLob
 
 '---------------------------------------------------------------------------------------

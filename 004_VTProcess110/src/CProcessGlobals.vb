@@ -210,6 +210,8 @@ Public Class CProcessGlobals
         End Get
         Set(value As CDataServer)
             modMain.goDataServer = value
+            ' The other libraries reach the data server as ZenveLor's goIDataServer.
+            ZenveLor.modMain.goIDataServer = value
         End Set
     End Property
 

@@ -25,6 +25,8 @@ Public Class CProcessLib
             ' application path.
             goCOTData = New CCOTData(AppPath() & "\Database\cot32.otd", True)
             goSeasonality = New CSeasonality(AppPath() & "\Database\season32.otd", True)
+            ' The licence object (090's CSecurity), as the other libraries make theirs.
+            If goSecurity Is Nothing Then goSecurity = New CSecurity
             goSecurity.Initialize()
 
             ' A thread's Name can be set only once and setting it again throws, so an existing

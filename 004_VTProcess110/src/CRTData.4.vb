@@ -10,7 +10,6 @@ Imports System.Security
 Imports System.Runtime.InteropServices
 
 Imports ZenveLor.modMain
-Imports ZenveLor.enuEventPriority
 Imports ZenveLor.modLocalize
 
 Imports ZenveLor
@@ -283,7 +282,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                     .lNumRecsRequested = .oTradePeriodPC.NumTradeBarsBetween(.dStartDate, .dEndDate) + 1
                 Else
                     ' Non-time-based periods count bars on the base period's trade calendar.
-                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZInvalid, Nothing)
+                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZSystem, Nothing)
                     .dEndDate = IIf(nBasePeriodicity = enuPeriodicity.enuPeriodMinutes, DataNow(), oTradePeriod.MakeTradeDate(DataNow))
                     .lNumRecsRequested = oTradePeriod.NumTradeBarsBetween(.dStartDate, .dEndDate) + 1
                 End If
@@ -426,7 +425,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
                 If .oPeriod.TimeBased Then
                     oTradePeriod = .oTradePeriodPC
                 Else
-                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZInvalid, Nothing)
+                    oTradePeriod = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nBasePeriodicity, nBaseCompression, enuNSTimeZone.enuTZSystem, Nothing)
                 End If
 
                 ' dBase is the request end. Minute bases and overnight sessions use now plus 15

@@ -81,11 +81,11 @@ Partial Public Class CRTData
             ' period uses its base for both pairs; all others use period and base. The
             ' all-sessions exchange is used only for periods below DayEOD.
             If .oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             ElseIf oPeriod.Calculated AndAlso oPeriod.TimeBased Then
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             Else
-                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                .oTradePeriodPC = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso .oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             End If
         End With
         PCRecord = nRetIdx
@@ -171,11 +171,11 @@ Partial Public Class CRTData
             ' This choice of exchange and trade period matches PCRecord and must stay in step with
             ' it.
             If oPeriod.BasePeriodicity = enuPeriodicity.enuPeriodTicks Then
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             ElseIf oPeriod.Calculated AndAlso oPeriod.TimeBased Then
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.BasePeriodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.BasePeriodicity, oPeriod.BaseCompression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             Else
-                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZInvalid, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
+                tp = goTradePeriodMgr.GetReferenceEx(msSymbol, msCountry, TIIf(mbAllSessions AndAlso oPeriod.Periodicity < enuPeriodicity.enuPeriodDaily, msExchangeAll, msExchange), oPeriod.Periodicity, oPeriod.Compression, oPeriod.BasePeriodicity, oPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
             End If
 
             oDP.Initialize(msSymbol, msCountry, msExchange, mnSymbolType, fTickSize, oPeriod, tp, oDPMgr, oCOT, oSeasonality, True)

@@ -354,7 +354,7 @@ Partial Public Class CRTData
             ' trade bars from dStartDate to now, not the number of bars in the requested period.
             If nPeriodicity > enuPeriodicity.enuPeriodMinutes Then
                 Dim tpTP As INSTradePeriodPC
-                tpTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, Nothing)
+                tpTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, Nothing)
                 nNumRecsToLoad = tpTP.NumTradeBarsBetween(dStartDate, goGlobals.OT_Now)
             End If
         End If
@@ -567,7 +567,7 @@ Partial Public Class CRTData
                 oStockData.Dispose()
             End Try
         Else
-            oTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZInvalid, Nothing)
+            oTP = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, Nothing)
             Return oTP.PriceModifier
         End If
 

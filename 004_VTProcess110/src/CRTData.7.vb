@@ -22,7 +22,6 @@ Imports ZenveLor.CSymbol
 Imports ZenveLor.CGateway
 Imports ZenveLor.modOTError
 Imports VTWeb110.CWAFDataDownload.nsWAFData.CWAFData
-Imports System.Windows.Forms
 Imports QuariVex.modPrilaVik
 Imports System
 Imports VelnoMex.CPeriod
@@ -182,7 +181,7 @@ Partial Public Class CRTData
           oBasePeriodPC = maryPCS(nIndex).oTradePeriodPC
           nMinRecs = maryPCS(nIndex).MinRecs
         Else
-          oBasePeriodPC = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nSavedPeriodicity, nCompression, enuNSTimeZone.enuTZInvalid, Nothing)
+          oBasePeriodPC = goTradePeriodMgr.GetReference(msSymbol, msCountry, msExchange, nSavedPeriodicity, nCompression, enuNSTimeZone.enuTZSystem, Nothing)
           nMinRecs = maryPCS(nIndex).MinRecs
         End If
       End If
@@ -430,12 +429,12 @@ Partial Public Class CRTData
       Return Nothing
     End If
 
-    dNewOpen = oTradePeriodPC.MakeOpenDate(dStartDate, False, False)
+    dNewOpen = oTradePeriodPC.MakeOpenDate(dStartDate)
     If DateTime.Compare(dNewOpen, #1/2/1970#) < 0 Then
       Return Nothing
     End If
 
-    dNewClose = oTradePeriodPC.MakeCloseDate(dNewOpen, True, False)
+    dNewClose = oTradePeriodPC.MakeCloseDate(dNewOpen)
 
     If DateTime.Compare(dNewClose, #1/2/1970#) < 0 Then
       Return Nothing
@@ -444,7 +443,7 @@ Partial Public Class CRTData
     ' If the close of the period containing the start lies after it, that period has not closed
     ' yet, so the close of the previous trade period is used.
     If (DateTime.Compare(dNewClose, dStartDate) > 0) Then
-      dNewClose = oTradePeriodPC.PrevTradeDate(dNewOpen, False, False)
+      dNewClose = oTradePeriodPC.PrevTradeDate(dNewOpen)
 
       If DateTime.Compare(dNewClose, #1/2/1970#) < 0 Then
         Return Nothing

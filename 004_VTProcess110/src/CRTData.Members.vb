@@ -16,7 +16,7 @@ Partial Public Class CRTData
     ''' <summary>
     ''' One timeframe of the symbol: its bars (oDP) and how far loading and requests have got.
     ''' </summary>
-    Friend Structure tRTDataPC
+    Friend Structure t_PCInfo
         Dim oPeriod As CPeriod
         Dim oDP As CDP
         Dim oTradePeriodPC As INSTradePeriodPC
@@ -37,6 +37,12 @@ Partial Public Class CRTData
         Dim dLastTickNotified As Date
         Dim dNextBar As Date
         Dim dNextBarNotified As Date
+        ' The trades received since the bars were last updated, oldest first.
+        Dim nTicks As Integer
+        Dim nMaxTicks As Integer
+        Dim adTimes() As Date
+        Dim afPrices() As Single
+        Dim afVolume() As Single
     End Structure
 
     ''' <summary>
@@ -99,11 +105,11 @@ Partial Public Class CRTData
     Private mnSourceIndex As Short
     Private mbNativeDataSource As Boolean
 
-    Private maryPCS() As tRTDataPC
+    Private maryPCS() As t_PCInfo = New t_PCInfo() {}
     Private mnPCCount As Integer
 
     Private mnHandle As Integer
-    Private mbEnabled As Boolean
+    Private mbEnabled As Boolean = True
     Private mbBadSymbol As Boolean
     Private mbDirty As Boolean
     Private mbIsDisposed As Boolean
@@ -122,23 +128,23 @@ Partial Public Class CRTData
     Private mafRatios() As Single = New Single() {}
 
     ' The last values of the real-time fields.
-    Private mfFieldOpen As Single
-    Private mfFieldHigh As Single
-    Private mfFieldLow As Single
-    Private mfFieldClose As Single
-    Private mfFieldLast As Single
-    Private mfFieldPrevClose As Single
-    Private mfFieldBid As Single
-    Private mfFieldAsk As Single
-    Private mfFieldVolume As Single
-    Private mfFieldOpenInt As Single
-    Private mfFieldTradeSize As Single
-    Private mfFieldBidSize As Single
-    Private mfFieldAskSize As Single
-    Private mfField52WeekHigh As Single
-    Private mfField52WeekLow As Single
-    Private mfFieldNet As Single
-    Private mfFieldNetPct As Single
+    Private mfFieldOpen As Double
+    Private mfFieldHigh As Double
+    Private mfFieldLow As Double
+    Private mfFieldClose As Double
+    Private mfFieldLast As Double
+    Private mfFieldPrevClose As Double
+    Private mfFieldBid As Double
+    Private mfFieldAsk As Double
+    Private mfFieldVolume As Double
+    Private mfFieldOpenInt As Double
+    Private mfFieldTradeSize As Double
+    Private mfFieldBidSize As Double
+    Private mfFieldAskSize As Double
+    Private mfField52WeekHigh As Double
+    Private mfField52WeekLow As Double
+    Private mfFieldNet As Double
+    Private mfFieldNetPct As Double
     Private msFieldBidExchange As String = String.Empty
     Private msFieldAskExchange As String = String.Empty
     Private msFieldBidIndicator As String = String.Empty

@@ -196,6 +196,26 @@ Public Class CSeasonality
     Private moCommodityData As SortedList
     Private moSeasonalityConn As CADOConnection
     Private mbLeaveDBOpen As Boolean
+
+    ''' <summary>
+    ''' Opens the seasonality database at sPath, creating it (its Seasonality table: a commodity's
+    ''' Symbol and its 249 values Rec1 to Rec249) when the program folder has none yet.
+    ''' </summary>
+    Public Sub New(ByVal sPath As String, ByVal bLeaveDBOpen As Boolean)
+        moCommodityData = New SortedList
+        mbLeaveDBOpen = bLeaveDBOpen
+        If Not IO.File.Exists(sPath) Then
+            Dim oSQL As New System.Text.StringBuilder("CREATE TABLE Seasonality (Symbol TEXT(50) NOT NULL PRIMARY KEY")
+            For nRec As Integer = 1 To 249
+                oSQL.Append(", Rec" & nRec & " SINGLE")
+            Next
+            Dim oDB As DAO.Database = VelnoMex.modUtility.goDBEngine().CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+            oDB.Execute(oSQL.Append(")").ToString())
+            oDB.Close()
+        End If
+        moSeasonalityConn = New CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sPath)
+        If mbLeaveDBOpen Then moSeasonalityConn.Open()
+    End Sub
 #End Region
 
 End Class

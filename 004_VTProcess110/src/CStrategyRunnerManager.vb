@@ -653,9 +653,9 @@ Public Class CStrategyRunnerManager
             atSymbols(nSignals).sExchange = order.Symbol.Exchange
             atSymbols(nSignals).nSymbolType = order.Symbol.Type
 
-            If (order.Event = IOrder.enuOrderEvent.oeEntry) Then
+            If (order.Event = IOrder.enuOrderEvent.enuOrderEnter) Then
                 anSignals(nSignals) = -9
-            ElseIf (order.Event = IOrder.enuOrderEvent.oeTrailingEntry) Then
+            ElseIf (order.Event = IOrder.enuOrderEvent.enuOrderTrailingEnter) Then
                 anSignals(nSignals) = -9
             Else
                 Log("Can't convert closing order to a signal: " & order.ToString())
@@ -686,10 +686,10 @@ Public Class CStrategyRunnerManager
             atSymbols(nSignals).sExchange = order.Symbol.Exchange
             atSymbols(nSignals).nSymbolType = order.Symbol.Type
 
-            If (order.Event = IOrder.enuOrderEvent.oeEntry) Then
-                anSignals(nSignals) = CInt(TIIf(order.Action = IOrder.enuOrderAction.oaBuy, -1, -2))
-            ElseIf (order.Event = IOrder.enuOrderEvent.oeTrailingEntry) Then
-                anSignals(nSignals) = CInt(TIIf(order.Action = IOrder.enuOrderAction.oaBuy, -3, -4))
+            If (order.Event = IOrder.enuOrderEvent.enuOrderEnter) Then
+                anSignals(nSignals) = CInt(TIIf(order.Action = IOrder.enuOrderAction.enuBuy, -1, -2))
+            ElseIf (order.Event = IOrder.enuOrderEvent.enuOrderTrailingEnter) Then
+                anSignals(nSignals) = CInt(TIIf(order.Action = IOrder.enuOrderAction.enuBuy, -3, -4))
             Else
                 Log("Can't convert opening order to a signal: " & order.ToString())
                 ' The key was already added above, so later opening orders for this symbol are
@@ -737,15 +737,15 @@ Public Class CStrategyRunnerManager
             ' Shown on every failed attempt, at most once per 5-minute window.
             MsgBox("Failed to connect to the Signals Server:" & vbNewLine & ex.Message, MsgBoxStyle.Exclamation, "Signals Server Error")
 
-            If Not (ex.InnerException Is Nothing) AndAlso TypeOf ex.InnerException Is TELDAREL.CNSException Then
-                If (CType(ex.InnerException, TELDAREL.CNSException).ErrorCode = TELDAREL.enuNSError.NotEntitled) Then
+            If Not (ex.InnerException Is Nothing) AndAlso TypeOf ex.InnerException Is ObviRia.CNSException Then
+                If (CType(ex.InnerException, ObviRia.CNSException).ErrorCode = ObviRia.enuNSError.enuNotEntitled) Then
                     Log("Failed to connect to the Signals Server: Not entitled")
                     ' Not entitled and invalid credentials turn server signals off and save
                     ' that under Options/ServerSignalsEnabled. Later calls that check
                     ' EnableServerSignals then return early.
                     goGlobals.EnableServerSignals = False
                     goGlobals.goIni.SaveData("Options", "ServerSignalsEnabled", False)
-                ElseIf (CType(ex.InnerException, TELDAREL.CNSException).ErrorCode = TELDAREL.enuNSError.InvalidCredentials) Then
+                ElseIf (CType(ex.InnerException, ObviRia.CNSException).ErrorCode = ObviRia.enuNSError.enuInvalidUserPassword) Then
                     Log("Failed to connect to the Signals Server: Invalid user or password.")
                     goGlobals.EnableServerSignals = False
                     goGlobals.goIni.SaveData("Options", "ServerSignalsEnabled", False)

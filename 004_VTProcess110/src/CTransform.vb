@@ -2403,7 +2403,8 @@ Partial Public Class CTransform
                 Dim sPeriod As String
                 Dim nAsDescrpition As CPeriod.enuCPeriodDescription = CPeriod.enuCPeriodDescription.enuRegular
                 sPeriod = sKey.Substring(0, sKey.IndexOf("_"))
-                CPeriod.GetTimeframe(sPeriod, nAsDescrpition, nPeriod, nCompression)
+                Dim nBasePeriod As enuPeriodicity, nBaseCompression As Short, sParameters As String = String.Empty
+                CPeriod.GetTimeframe(sPeriod, nAsDescrpition, nPeriod, nCompression, nBasePeriod, nBaseCompression, sParameters)
 
             End If
 

@@ -14,12 +14,23 @@ Public Module modDLLs
 
 #Region "OTUTIL.DLL"
     'VB5 Connectors (OTUtil.dll)
-    Friend Declare Function ConvertDateToInteger Lib "Dlls\OTUtil110.dll" Alias "ConvertDateToLong" (ByVal year As Short, ByVal mday As Short, ByVal month As Short, ByVal hour As Short, ByVal minute As Short, ByVal second As Short) As Integer
     ''' <summary>
-    ''' Alias keeps the native export name; the native Long is 32 bits, hence Integer here. Date
-    ''' parts go in year, day, month order, the same as ConvertDateToInteger above.
+    ''' The data files' date: seconds since 1/1/1970 (ConvertDateToLong), from years counted from
+    ''' 1900 and the day before the month.
     ''' </summary>
-    Friend Declare Sub ConvertIntegerToDate Lib "Dlls\OTUtil110.dll" Alias "ConvertLongToDate" (ByVal lTime As Integer, ByRef year As Short, ByRef mday As Short, ByRef month As Short, ByRef hour As Short, ByRef minute As Short, ByRef second As Short)
+    Friend Function ConvertDateToInteger(ByVal year As Short, ByVal mday As Short, ByVal month As Short, ByVal hour As Short, ByVal minute As Short, ByVal second As Short) As Integer
+        Return CInt((New Date(year + 1900, month, mday, hour, minute, second) - NativeDateOrigin).TotalSeconds)
+    End Function
+    ''' <summary>
+    ''' The reverse (ConvertLongToDate); date parts come back in year, day, month order, the same
+    ''' as ConvertDateToInteger above.
+    ''' </summary>
+    Friend Sub ConvertIntegerToDate(ByVal lTime As Integer, ByRef year As Short, ByRef mday As Short, ByRef month As Short, ByRef hour As Short, ByRef minute As Short, ByRef second As Short)
+        Dim dDate As Date = NativeDateOrigin.AddSeconds(lTime)
+        year = CShort(dDate.Year - 1900) : mday = CShort(dDate.Day) : month = CShort(dDate.Month)
+        hour = CShort(dDate.Hour) : minute = CShort(dDate.Minute) : second = CShort(dDate.Second)
+    End Sub
+    Private ReadOnly NativeDateOrigin As New Date(1970, 1, 1)
     Friend Declare Function GetNumRec Lib "Dlls\OTUtil110.dll" (ByVal DP As Integer) As Integer
     Friend Declare Function GetPeriodDP Lib "Dlls\OTUtil110.dll" (ByVal DP As Integer, ByVal lPeriod As Integer, ByVal iCompression As Short) As Integer
     Friend Declare Function GetDPObject Lib "Dlls\OTUtil110.dll" (ByVal DP As Integer) As IOTDP

@@ -50,6 +50,13 @@ Public MustInherit Class CNSDPBase
     Public MustOverride Function FindRecordByCloseDate(ByVal dDate As Date) As Integer Implements INSDP.FindRecordByCloseDate
 
     ''' <summary>
+    ''' The record of the bar an order was submitted on, -1 when the data has no such bar.
+    ''' </summary>
+    Public Function RecordForOrder(ByVal oOrder As IOrder) As Integer
+        Return FindRecordByDate(oOrder.BarSubmittedDate)
+    End Function
+
+    ''' <summary>
     ''' Get a data provider with a different time frame
     ''' </summary>
     ''' <param name="nType"></param>

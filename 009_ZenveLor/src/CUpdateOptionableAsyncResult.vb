@@ -28,6 +28,18 @@ Public Class CUpdateOptionableAsyncResult
     Private moSyncLock As ReaderWriterLockSlim
 #End Region
 
+    Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, _
+                   ByVal oState As Object, ByVal oCallback As IOptionsDataManager.UpdateOptionableAsyncCallback)
+        msSymbol = sSymbol
+        msCountry = sCountry
+        msExchange = sExchange
+        mnSymbolType = nSymbolType
+        moState = oState
+        moCallback = oCallback
+        moWaitHandle = New AutoResetEvent(False)
+        moSyncLock = New ReaderWriterLockSlim()
+    End Sub
+
 
 #Region "Async Result Impl"
     Public ReadOnly Property AsyncState() As Object Implements IAsyncResult.AsyncState

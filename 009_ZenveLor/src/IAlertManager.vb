@@ -19,6 +19,8 @@ Imports System.Runtime.InteropServices
   ''' assigned numbers count.
   ''' </summary>
   <Guid("A892D181-9FA1-4624-8CD6-E09949E5F293")> Enum enuAlertType
+    ' No alert type yet: what a stored alert without one reads as (088 CAlertData).
+    ALERT_Undefined = 0
     ALERT_NewSignalAnySymbol = -2
     ALERT_NewSignalByGroup = -5
     ALERT_NewSignal = -1

@@ -132,6 +132,9 @@ Public Interface IOrder
         enuOrderAsOfClosePrice
         enuOrderCloseAlertExceeded
         enuOrderPriceAlertExceeded
+        ' An entry on a trailing order, as the signals server reports opening orders (004
+        ' CStrategyRunnerManager tells it from a plain enuOrderEnter).
+        enuOrderTrailingEnter
     End Enum
     ''' <summary>
     ''' enuAboveClose is 0, so an unset offset direction reads as enuAboveClose.

@@ -72,5 +72,7 @@ Public Interface IVTMDIMainUIPopup
    Property mnuPopupChartBookDeleteEnabled() As Boolean
    Property mnuPopupChartBookCopyLayoutEnabled() As Boolean
    Property mnuPopupPositionsPlotAllFloatingChartsVisible() As Boolean
+   'The click of a leading-indicator clock item added at run time (its Tag is the map):
+   Sub mnuPopupLeadingIndicatorAddClock_Click(ByVal sender As System.Object, ByVal eventArgs As System.EventArgs)
 
 End Interface

@@ -62,6 +62,9 @@ Public Interface IZalviRo
     ReadOnly Property LineWidthDefault(ByVal nIndex As Integer) As Short
     Property LineStyle(ByVal nIndex As Integer) As enuLineStyle
     Property LineWidth(ByVal nIndex As Integer) As Short
+    ''' <summary>The colour of a line as a Win32 colour (the chart draws with it).</summary>
+    Property LineColor(ByVal nIndex As Integer) As Integer
+    ReadOnly Property LineColorDefault(ByVal nIndex As Integer) As Integer
     ReadOnly Property PlotType() As enuPlotType
     ReadOnly Property SupportsHeatmap() As Boolean
     Sub SetSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)

@@ -54,4 +54,5 @@ Public Enum enuDrawCommand
     enuDrawSineWave = 35
     enuDrawSupResAlert = 36
     enuDrawEightsAlert = 37
+    enuDrawTrendlineAlert = 38                              ' A trend line with an alert on its crossing
 End Enum

@@ -17,4 +17,6 @@ Public Enum enuLineStyle
     enuLineStyleDashDot = 3
     enuLineStyleDashDotDot = 4
     enuLineStyleLast = 4
+    ''' <summary>No line is drawn (the money zone chart's outlines).</summary>
+    enuLSTransparent = 5
 End Enum

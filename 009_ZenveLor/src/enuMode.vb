@@ -25,4 +25,35 @@ Public Enum enuMode
     SIMULATION_MODE
 
     HOT_STRATEGY_FINDER_MODE
+
+    ''' <summary>
+    ''' Modes of other editions that 089 CyraLia's chart code tests for; this program never
+    ''' enters them, so their branches never run.
+    ''' </summary>
+    DAILY_ANALYSIS = 100
+    PATTERN_EDITOR
+    Edit
+    Formula
+    Intraday
+    Lite
+    Test
+    eEquityCurveMode
+    ePerformanceCurveMode
+    enuModeAnalysis
+    enuModeDebug
+    enuModeEngine
+    enuModeMutualFundManager
+    enuModePravahan2
+    enuModePravahan3
+    enuModeTechnicalAnalysis
+    enuModeTest
+    enuModeVertedge
+    enuModeVerthedge
+    modeEdit
+    modeFTICE
+    modeLetterSend
+    modeStudy
+    nMODE_DEALPRINTING
+    nMODE_ELEMENTS
+    nMODE_PRINTING
 End Enum

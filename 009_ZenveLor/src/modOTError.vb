@@ -336,7 +336,7 @@ Imports System.Collections.Generic
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
         Finally
-            moLogFile.Close()
+            moLogFile?.Close()
             ' InitLogWriter releases the lock itself when it fails. The release here is
             ' conditional to avoid releasing twice.
             If moLogLock.IsWriterLockHeld Then
@@ -399,6 +399,15 @@ Imports System.Collections.Generic
         LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, Err.Number, oException.Message, oException.StackTrace, True, mbSilentReport)
     End Sub
 
+    ''' <summary>
+    ''' The form of the On Error handlers: the Err object and the line it was raised on (Erl);
+    ''' logged as the other overloads with bTopRoutine.
+    ''' </summary>
+    Public Sub LogError(ByVal oErr As ErrObject, ByVal nLine As Integer, Optional ByVal sSource As String = Nothing, Optional ByVal bTopRoutine As Boolean = False)
+        Dim oException As Exception = If(oErr.GetException(), New Exception(oErr.Description))
+        LogErrorInternal(ErrorData(System.Reflection.Assembly.GetCallingAssembly.FullName), oException, oErr.Number, oErr.Description & If(nLine > 0, " (line " & nLine & ")", ""), oException.StackTrace, bTopRoutine, mbSilentReport)
+    End Sub
+
     Public Sub LogHeader(ByVal sHeader As String)
 
         Dim oInfo As FileVersionInfo
@@ -430,7 +439,7 @@ Imports System.Collections.Generic
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
         Finally
-            moLogFile.Close()
+            moLogFile?.Close()
             If moLogLock.IsWriterLockHeld Then
                 moLogLock.ReleaseWriterLock()
             End If
@@ -878,7 +887,7 @@ HandleGenericSystemError:
         Finally
             ' Pairs with the lock taken in InitLogWriter. The check covers the case where
             ' InitLogWriter failed and already released it.
-            moLogFile.Close()
+            moLogFile?.Close()
             If moLogLock.IsWriterLockHeld Then
                 moLogLock.ReleaseWriterLock()
             End If

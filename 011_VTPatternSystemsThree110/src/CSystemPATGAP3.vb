@@ -16,6 +16,15 @@ Public Class CSystemPATGAP3
     Private moPattern As CPatternGap3
     ' WarningEndDeclarations
 
+    Public Sub New()
+        moPattern = New CPatternGap3
+        InitializeDescription("Gap Pattern 3", "PATGAP3", "Long at the close of the bar that completes a bullish gap, short at a bearish one, with the settings of the gap pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     ' WarningBeginHelp
     ' WarningEndHelp
     ' WarningBeginPropertiesAndMethods
@@ -78,7 +87,7 @@ Public Class CSystemPATGAP3
             ' system 0, 1 and 2.
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)
@@ -114,7 +123,7 @@ Public Class CSystemPATGAP3
 
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)

@@ -17,6 +17,16 @@ Public Class CSystemPATSAR
     Private moPattern As CPatternSupportResistance3
     ' WarningEndDeclarations
 
+    Public Sub New()
+        moPattern = New CPatternSupportResistance3
+        InitializeDescription("Support and Resistance Pattern", "PATSAR", "Long when price breaks out upward through a support or resistance line, short when it breaks out downward, for lines between the minimum and maximum length, with the settings of the pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(4, New String() {"Bearish Breakout", "Bullish Breakout", "Forming Line", "ATR Band"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     ' WarningBeginHelp
     ' WarningEndHelp
     ' WarningBeginPropertiesAndMethods
@@ -76,7 +86,7 @@ Public Class CSystemPATSAR
             ' number of non-editable parameters skipped so far.
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)
@@ -118,7 +128,7 @@ Public Class CSystemPATSAR
 
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)
@@ -152,7 +162,7 @@ Public Class CSystemPATSAR
 
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex2)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex2)

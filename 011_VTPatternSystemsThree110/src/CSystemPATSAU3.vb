@@ -18,6 +18,15 @@ Public Class CSystemPATSAU3
 
     ' WarningEndDeclarations
 
+    Public Sub New()
+        moPattern = New CPatternSaucer3
+        InitializeDescription("Saucer Pattern 3", "PATSAU3", "Long at the close of the bar that completes a saucer, short at a rounded top, with the settings of the saucer pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(2, New String() {"Rounded Top", "Saucer"})
+    End Sub
+
     ' WarningBeginHelp
     ' WarningEndHelp
     ' WarningBeginPropertiesAndMethods
@@ -78,7 +87,7 @@ Public Class CSystemPATSAU3
             ' system 2.
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)
@@ -114,7 +123,7 @@ Public Class CSystemPATSAU3
 
             For i = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(i) Then
-                    If moPattern.ParameterType(i) = enuParamType.szstr Then
+                    If moPattern.ParameterType(i) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(i) = ParameterValueString(nIndex)
                     Else
                         moPattern.ParameterValue(i) = ParameterValue(nIndex)

@@ -14,6 +14,16 @@ Public Class CSystemPATTDL
     ''' of each call, so any value not rewritten keeps whatever the previous call left.
     ''' </summary>
     Private moPattern As CPatternTrendlines3
+
+    Public Sub New()
+        moPattern = New CPatternTrendlines3
+        InitializeDescription("Trendline Pattern", "PATTDL", "Long when price breaks a trend line upward, short when it breaks one downward, for lines between the minimum and maximum length, with the settings of the trend-line pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(6, New String() {"Bearish Line", "Bullish Line", "Bearish Extension", "Bullish Extension", "Forming Line", "ATR Band"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
   
 #Region "Advisor Text"
 
@@ -93,7 +103,7 @@ Public Class CSystemPATTDL
                 If moPattern.ParameterEditable(lCtr) Then
                     ' File-type parameters travel as strings; every other type is copied as a
                     ' number.
-                    If moPattern.ParameterType(lCtr) = enuParamType.File _
+                    If moPattern.ParameterType(lCtr) = enuParamType.enuParamTypeString _
                         Then
                         moPattern.ParameterValueString(lCtr) = Me.ParameterValueString(lUserCtr)
 
@@ -154,7 +164,7 @@ Public Class CSystemPATTDL
             ' Same editable-only mapping as in CreateSignals; the two loops must stay in step.
             For lParamCtr = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(lParamCtr) Then
-                    If moPattern.ParameterType(lParamCtr) = enuParamType.File _
+                    If moPattern.ParameterType(lParamCtr) = enuParamType.enuParamTypeString _
                         Then
                         moPattern.ParameterValueString(lParamCtr) = Me.ParameterValueString(lUserCtr)
 
@@ -210,7 +220,7 @@ Public Class CSystemPATTDL
             lUserCtr = 0
             For lCtr = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(lCtr) Then
-                    If moPattern.ParameterType(lCtr) = enuParamType.File _
+                    If moPattern.ParameterType(lCtr) = enuParamType.enuParamTypeString _
                         Then
                         moPattern.ParameterValueString(lCtr) = Me.ParameterValueString(lUserCtr)
 

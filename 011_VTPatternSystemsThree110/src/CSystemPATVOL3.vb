@@ -14,6 +14,15 @@ Public Class CSystemPATVOL3
     ''' Shared across calls; each entry point rewrites its editable parameters before use.
     ''' </summary>
     Private moPattern As CPatternVolume3
+
+    Public Sub New()
+        moPattern = New CPatternVolume3
+        InitializeDescription("Volume Pattern 3", "PATVOL3", "Long at the close of the bar that completes a bullish volume pattern, short at a bearish one, with the settings of the volume pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
   
 #Region "Advisor Text"
 
@@ -88,7 +97,7 @@ Public Class CSystemPATVOL3
             ' must keep the same ordering.
             For lCtr = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(lCtr) Then
-                    If moPattern.ParameterType(lCtr) = enuParamType.File _
+                    If moPattern.ParameterType(lCtr) = enuParamType.enuParamTypeString _
                         Then
                         moPattern.ParameterValueString(lCtr) = Me.ParameterValueString(lUserCtr)
 
@@ -144,7 +153,7 @@ Public Class CSystemPATVOL3
             ' settings.
             For lParamCtr = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(lParamCtr) Then
-                    If moPattern.ParameterType(lParamCtr) = enuParamType.File _
+                    If moPattern.ParameterType(lParamCtr) = enuParamType.enuParamTypeString _
                         Then
                         moPattern.ParameterValueString(lParamCtr) = Me.ParameterValueString(lUserCtr)
 

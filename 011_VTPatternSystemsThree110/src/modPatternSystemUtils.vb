@@ -9,15 +9,16 @@ Imports VTPatternsThree110
 Public Module modPatternSystemUtils
 
     ''' <summary>
-    ''' Convenience overload with no pattern-code filter and every term allowed (empty code, ptAll).
+    ''' Convenience overload with no pattern-code filter and every term allowed (empty code, all
+    ''' three terms); without lengths, no length filter either.
     ''' </summary>
     Public Function RunSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, _
                             ByRef oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, _
                             ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean, _
                             ByVal oPattern As CPatternBase, ByVal nPatternPower As enuPatternPower, _
-                            ByVal nMinLength As Integer, ByVal nMaxLength As Integer) As CPatternBase.TypePatternResult()
+                            Optional ByVal nMinLength As Integer = 0, Optional ByVal nMaxLength As Integer = Integer.MaxValue) As CPatternBase.TypePatternResult()
         Return RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, oPlot, bPlot, oPattern,
-                          nPatternPower, nMinLength, nMaxLength, "", CPatternPlotManager.enuPatternTerm.ptAll)
+                          nPatternPower, nMinLength, nMaxLength, "", CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
     End Function
 
     ''' <summary>
@@ -29,7 +30,7 @@ Public Module modPatternSystemUtils
                             ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean, _
                             ByVal oPattern As CPatternBase, ByVal nPatternPower As enuPatternPower, _
                             ByVal nMinLength As Integer, ByVal nMaxLength As Integer,
-                            ByVal sPatternCode As String, ByVal nTerm As CPatternPlotManager.enuPatternTerm) As CPatternBase.TypePatternResult()
+                            ByVal sPatternCode As String, Optional ByVal nTerm As CPatternPlotManager.enuPatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermSML) As CPatternBase.TypePatternResult()
         '=============================================================================
         'for some patterns, the start record can be the same as the end record
         'these patterns will skip subsequent processing, so we need to check for
@@ -75,9 +76,9 @@ Public Module modPatternSystemUtils
 
                 Dim nSignal As enuSignals
 
-                ' Any direction other than spBuy becomes a sell.
-                nSignal = IIf(tResults(lBarCount).nDirection = CPatternBase.enuSignalSign.spBuy, _
-                        enuSignals.tlBuy, enuSignals.tlSell)
+                ' Any direction other than long becomes a sell.
+                nSignal = IIf(tResults(lBarCount).nDirection = CPatternBase.enuSignalSign.enuLong, _
+                        enuSignals.enuSignalsLong, enuSignals.enuSignalsShort)
 
                 'add a signal only if the signal is within range
                 If lNewEndRec >= nStartRec And lNewEndRec <= nEndRec AndAlso _
@@ -88,12 +89,12 @@ Public Module modPatternSystemUtils
                     lSignalRecLast = lNewEndRec
 
                     ' A buy is added at the close of its end record straight away.
-                    If nSignal = enuSignals.tlBuy Then
+                    If nSignal = enuSignals.enuSignalsLong Then
                         'if this is a long pattern, add the signal right away
                         'note that if we find sell signals occuring AFTER a
                         'a buy signal at the same time, we do nothing
                         oSignals.AddSignalToPlot(nSignal, lNewEndRec, _
-                                                  oDP.Close(lNewEndRec), enuPCDChartZone.pcdZoneOne)
+                                                  oDP.Close(lNewEndRec), enuPCDChartZone.enuChartZonePricePlot)
 
                         'save the pattern results
                         ReDim Preserve oResults(lNewSignalCtr)
@@ -113,7 +114,7 @@ Public Module modPatternSystemUtils
                         Do While y < UBound(tResults) AndAlso oDP.FindRecordByDate(tResults(y).dEndDate) = lNewEndRec
                             'get new start rec
                             nStartRec = oDP.FindRecordByDate(tResults(y).dStartDate)
-                            If tResults(y).nDirection = CPatternBase.enuSignalSign.spBuy And _
+                            If tResults(y).nDirection = CPatternBase.enuSignalSign.enuLong And _
                                 IsSignal(nStartRec, lNewEndRec, nMinLength, nMaxLength, nPatternPower, _
                                         tResults(y), oPattern, sPatternCode, nTerm) Then
                                 bSignal = True
@@ -130,12 +131,12 @@ Public Module modPatternSystemUtils
                         If bSignal Then
                             ' bSignal is True only when the loop exited on a qualifying buy, so y
                             ' still points at that buy.
-                            nSignal = IIf(tResults(y).nDirection = CPatternBase.enuSignalSign.spBuy, _
-                                            enuSignals.tlBuy, enuSignals.tlSell)
+                            nSignal = IIf(tResults(y).nDirection = CPatternBase.enuSignalSign.enuLong, _
+                                            enuSignals.enuSignalsLong, enuSignals.enuSignalsShort)
                         End If
 
                         oSignals.AddSignalToPlot(nSignal, lNewEndRec, _
-                                                oDP.Close(lNewEndRec), enuPCDChartZone.pcdZoneOne)
+                                                oDP.Close(lNewEndRec), enuPCDChartZone.enuChartZonePricePlot)
 
                         'save the pattern results
                         ReDim Preserve oResults(lNewSignalCtr)
@@ -154,8 +155,8 @@ Public Module modPatternSystemUtils
     End Function
 
     ''' <summary>
-    ''' True only when every test passes: length within nMinLength to nMaxlength inclusive, type
-    ''' ptTopBottom, strength at least nPatternPower, matching code if one is given, and a length
+    ''' True only when every test passes: length within nMinLength to nMaxlength inclusive, a formed
+    ''' (confirmed) pattern, strength at least nPatternPower, matching code if one is given, and a length
     ''' that fits nTerm.
     ''' </summary>
     Private Function IsSignal(ByVal nStartRec As Integer, ByVal nEndRec As Integer,
@@ -191,8 +192,8 @@ Public Module modPatternSystemUtils
 
         'pattern term
         bWithinTerm = CPatternUtils.WithinTerm(nEndRec - nStartRec, nTerm)
-        ' Patterns of any type other than ptTopBottom never produce a signal.
-        If Not bWithinLengthRange OrElse tPattern.nType <> CPatternBase.enuPatternType.ptTopBottom OrElse
+        ' Patterns still forming or expired never produce a signal.
+        If Not bWithinLengthRange OrElse tPattern.nType <> CPatternBase.enuPatternType.enuPatternFormed OrElse
             tPattern.nStrength < nPatternPower OrElse Not bStrength OrElse Not bWithinTerm Then
             Return False
         End If
@@ -221,7 +222,7 @@ Public Module modPatternSystemUtils
 
         If Not oResults Is Nothing Then
             For nCtr = 0 To UBound(oResults)
-                nSignal = IIf(oResults(nCtr).nDirection = CPatternBase.enuSignalSign.spBuy, enuSignals.tlBuy, enuSignals.tlSell)
+                nSignal = IIf(oResults(nCtr).nDirection = CPatternBase.enuSignalSign.enuLong, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort)
                 'store measurement in the location of the signal
                 lSignalRec = oDP.FindRecordByDate(oResults(nCtr).dEndDate)
                 ' When several patterns end on the same record, the last one in result order wins.
@@ -268,5 +269,31 @@ Public Module modPatternSystemUtils
         CType(oPlot, CSystemPlotExBase).PlotPriceSignals(oSignals)
 
     End Sub
+
+    ''' <summary>
+    ''' The parameters of a system that hands its own, in order, to the editable parameters of
+    ''' oPattern (as the systems' CreateSignals copy them) and reads the one after them as the
+    ''' pattern power: names, types and defaults as the pattern has them, the power off (every
+    ''' strength). Returns their number.
+    ''' </summary>
+    Public Function PatternSystemParameters(ByVal oPattern As CPatternBase, ByRef asName() As String, ByRef anType() As enuParamType, ByRef afDefault() As Single) As Integer
+        Dim lstName As New List(Of String), lstType As New List(Of enuParamType), lstDefault As New List(Of Single)
+
+        For i As Integer = 0 To oPattern.NumParameters - 1
+            If oPattern.ParameterEditable(i) Then
+                lstName.Add(oPattern.ParameterName(i))
+                lstType.Add(oPattern.ParameterType(i))
+                lstDefault.Add(oPattern.ParameterFixedValue(i))
+            End If
+        Next i
+        lstName.Add("Pattern Power")
+        lstType.Add(enuParamType.enuParamTypeInteger)
+        lstDefault.Add(enuPatternPower.enuPatternPowerOff)
+
+        asName = lstName.ToArray()
+        anType = lstType.ToArray()
+        afDefault = lstDefault.ToArray()
+        Return asName.Length
+    End Function
 
 End Module

@@ -14,6 +14,14 @@ Public Class CSystemPATCAN5
 
     Private moPattern As CPatternCandle3
 
+    Public Sub New()
+        moPattern = New CPatternCandle3
+        InitializeDescription("Candle Pattern 5", "PATCAN5", "Long at the close of the bar that completes a bullish candle pattern, short at a bearish one, for one candle pattern or all (pattern code 0) of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNativeInfo As String = String.Empty

@@ -17,6 +17,15 @@ Public Class CSystemPATCHN3
     Dim moPattern As CPatternChannels
 #End Region
 
+    Public Sub New()
+        moPattern = New CPatternChannels
+        InitializeDescription("Channel Pattern 3", "PATCHN3", "Long when price leaves a channel upward, short when it leaves one downward, with the settings of the channel pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
 #Region "Methods and Functions"
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         Dim sNativeInfo As String = String.Empty
@@ -36,7 +45,7 @@ Public Class CSystemPATCHN3
             For nCount = 0 To moPattern.NumParameters - 1
 
                 If moPattern.ParameterEditable(nCount) Then
-                    If moPattern.ParameterType(nCount) = ZenveLor.enuParamType.Text Then
+                    If moPattern.ParameterType(nCount) = ZenveLor.enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(nCount) = Me.ParameterValueString(nParameterCount)
                     Else
                         moPattern.ParameterValue(nCount) = Me.ParameterValue(nParameterCount)
@@ -64,7 +73,7 @@ Public Class CSystemPATCHN3
             For nCount = 0 To moPattern.NumParameters - 1
 
                 If moPattern.ParameterEditable(nCount) Then
-                    If moPattern.ParameterType(nCount) = ZenveLor.enuParamType.Text Then
+                    If moPattern.ParameterType(nCount) = ZenveLor.enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(nCount) = Me.ParameterValueString(nParameterCount)
                     Else
                         moPattern.ParameterValue(nCount) = Me.ParameterValue(nParameterCount)

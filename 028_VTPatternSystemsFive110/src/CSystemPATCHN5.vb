@@ -16,6 +16,14 @@ Public Class CSystemPATCHN5
     Private moPattern As vtPatternsFour110.CPatternChannels
 #End Region
 
+    Public Sub New()
+        moPattern = New CPatternChannels
+        InitializeDescription("Channel Pattern 5", "PATCHN5", "Long when price leaves a channel upward, short when it leaves one downward, for channels of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNativeInfo As String = String.Empty

@@ -16,6 +16,15 @@ Public Class CSystemPATCON5
     '-------------------------------------------------------------------------------
     Private moPattern As CPatternConsolidations3
     '*** END OF "CLASS LEVEL VARIABLE" SECTION *************************************
+
+    Public Sub New()
+        moPattern = New CPatternConsolidations3
+        InitializeDescription("Consolidation Pattern 5", "PATCON5", "Long when price leaves a consolidation upward, short when it leaves one downward, for one pattern code or all (0), the chosen terms and at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(5, New String() {"Pattern Code", "Short Term", "Medium Term", "Long Term", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger}, New Single() {0, 1, 1, 1, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(3, New String() {"Bearish", "Bullish", "Trend Line"})
+    End Sub
+
     ' **************************************************************************
     ' * AdvisorText
     ' *
@@ -149,13 +158,13 @@ Public Class CSystemPATCON5
             ' nWhichTerms starts at 0, and each switched-on parameter adds its term exactly once,
             ' so the sum combines the chosen terms. With parameters 1 to 3 all zero, it stays 0.
             If (Me.ParameterValue(1) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_INLINE
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermShort
             End If
             If (Me.ParameterValue(2) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_CONTINUES
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermMedium
             End If
             If (Me.ParameterValue(3) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_COMPLETES
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermLong
             End If
 
             ' CInt rounds the stored Single before it becomes an enuPatternPower value.
@@ -215,13 +224,13 @@ Public Class CSystemPATCON5
             End If
 
             If (Me.ParameterValue(1) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_INLINE
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermShort
             End If
             If (Me.ParameterValue(2) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_CONTINUES
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermMedium
             End If
             If (Me.ParameterValue(3) <> 0) Then
-                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.PT_COMPLETES
+                nWhichTerms = nWhichTerms + CPatternPlotManager.enuPatternTerm.enuPatternTermLong
             End If
 
             ePatternPower = CInt(Me.ParameterValue(4))

@@ -16,6 +16,15 @@ Public Class CSystemPATCUP3
     Private moPattern As CPatternCupHandle
     '*** END OF "CLASS LEVEL VARIABLE" SECTION *************************************
 
+    Public Sub New()
+        moPattern = New CPatternCupHandle
+        InitializeDescription("Cup and Handle Pattern 3", "PATCUP3", "Long when price breaks out of a cup and handle, with the settings of the cup and handle pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(1, New String() {"Cup and Handle"})
+    End Sub
+
     Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, _
                                 ByVal oSignals As CSignalsBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
@@ -41,7 +50,7 @@ Public Class CSystemPATCUP3
             For nParam = 0 To moPattern.NumParameters - 1
                 If (moPattern.ParameterEditable(nParam) = True) Then
                     'DIRECTION IS A STRING
-                    If (moPattern.ParameterType(nParam) = enuParamType.PT_STRING) Then
+                    If (moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString) Then
                         moPattern.ParameterValueString(nParam) = Me.ParameterValueString(lParamIndex)
                     Else
                         moPattern.ParameterValue(nParam) = Me.ParameterValue(lParamIndex)
@@ -79,7 +88,7 @@ Public Class CSystemPATCUP3
             For nParam = 0 To moPattern.NumParameters - 1
                 If (moPattern.ParameterEditable(nParam) = True) Then
                     'DIRECTION IS A STRING
-                    If (moPattern.ParameterType(nParam) = enuParamType.PT_STRING) Then
+                    If (moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString) Then
                         moPattern.ParameterValueString(nParam) = Me.ParameterValueString(lParamIndex)
                     Else
                         moPattern.ParameterValue(nParam) = Me.ParameterValue(lParamIndex)

@@ -15,6 +15,14 @@ Public Class CSystemPATCUP5
     Private moPattern As CPatternCupHandle
     '*** END OF "CLASS LEVEL VARIABLE" SECTION *************************************
 
+    Public Sub New()
+        moPattern = New CPatternCupHandle
+        InitializeDescription("Cup and Handle Pattern 5", "PATCUP5", "Long when price breaks out of a cup and handle, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(1, New String() {"Cup and Handle"})
+    End Sub
+
     ' **************************************************************************
     ' * AdvisorText
     ' *
@@ -137,11 +145,11 @@ Public Class CSystemPATCUP5
             ' CInt rounds it before the enum conversion.
             ePatternPower = CInt(Me.ParameterValue(0))
             ' No plot object and False are passed, so only signals are written and the returned
-            ' results are discarded. PT_ALL_TERMS is fixed because this system has no term
+            ' results are discarded. All three terms are fixed because this system has no term
             ' switches.
             RunSignals(lStartRec, lEndRec, _
                                     oDP, oSignals, oIndicators, Nothing, False, moPattern, ePatternPower, _
-                                    nRec, nMaxVectorsToTry, sPatternCode, CPatternPlotManager.enuPatternTerm.PT_ALL_TERMS)
+                                    nRec, nMaxVectorsToTry, sPatternCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
@@ -188,7 +196,7 @@ Public Class CSystemPATCUP5
             ' every pattern is found for the chart. With NumRec at 0 the end record is -1.
             pat = RunSignals(0, oDP.NumRec - 1, _
                                     oDP, oSignals, oIndicators, oPlot, True, _
-                                    moPattern, ePatternPower, nRec, nMaxVectorsToTry, sPatternCode, CPatternPlotManager.enuPatternTerm.PT_ALL_TERMS)
+                                    moPattern, ePatternPower, nRec, nMaxVectorsToTry, sPatternCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
 
             ' Draws the results returned above on oPlot.
             PlotSignals(pat, oDP, oSignals, oIndicators, oPlot, True, moPattern)

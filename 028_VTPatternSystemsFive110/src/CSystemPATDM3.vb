@@ -14,6 +14,15 @@ Public Class CSystemPATDM3
     Private moPattern As CPatternTopBottom
     '*** END OF "CLASS LEVEL VARIABLE" SECTION *************************************
 
+    Public Sub New()
+        moPattern = New CPatternTopBottom
+        InitializeDescription("Double Top/Bottom Pattern 3", "PATDM3", "Long when price confirms a double or triple bottom, short when it confirms a double or triple top, with the settings of the top/bottom pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
+    End Sub
+
     Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, _
                                 ByVal oSignals As CSignalsBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
@@ -39,7 +48,7 @@ Public Class CSystemPATDM3
             For nParam = 0 To moPattern.NumParameters - 1
                 If (moPattern.ParameterEditable(nParam) = True) Then
                     'DIRECTION IS A STRING
-                    If (moPattern.ParameterType(nParam) = enuParamType.PT_STRING) Then
+                    If (moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString) Then
                         moPattern.ParameterValueString(nParam) = Me.ParameterValueString(lParamIndex)
                     Else
                         moPattern.ParameterValue(nParam) = Me.ParameterValue(lParamIndex)
@@ -78,7 +87,7 @@ Public Class CSystemPATDM3
             For nParam = 0 To moPattern.NumParameters - 1
                 If (moPattern.ParameterEditable(nParam) = True) Then
                     'DIRECTION IS A STRING
-                    If (moPattern.ParameterType(nParam) = enuParamType.PT_STRING) Then
+                    If (moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString) Then
                         moPattern.ParameterValueString(nParam) = Me.ParameterValueString(lParamIndex)
                     Else
                         moPattern.ParameterValue(nParam) = Me.ParameterValue(lParamIndex)

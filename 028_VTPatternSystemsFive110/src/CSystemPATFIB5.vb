@@ -18,6 +18,14 @@ Public Class CSystemPATFIB5
 
     Dim moPattern As CPatternFibonacci3
 
+    Public Sub New()
+        moPattern = New CPatternFibonacci3
+        InitializeDescription("Fibonacci Retracement Pattern 5", "PATFIB5", "Long when a close confirms a bullish Fibonacci retracement, short at a bearish one, for one retracement code or all (0), the chosen swing terms and at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(5, New String() {"Pattern Code", "Short Term", "Medium Term", "Long Term", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger}, New Single() {0, 1, 1, 1, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
     ' DateTime  : 1/26/2015 07:02
@@ -120,11 +128,11 @@ Public Class CSystemPATFIB5
             End If
             
             'Pattern Terms
-            If ParameterValue(1) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm1
+            If ParameterValue(1) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermShort
             ' nTerm starts at zero and each nonzero term parameter adds one bit. With parameters 1
-            ' and 3 set it becomes atTerm1 Or atTerm3; with none set no term is passed.
-            If ParameterValue(2) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm2
-            If ParameterValue(3) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm3
+            ' and 3 set it becomes short Or long term; with none set no term is passed.
+            If ParameterValue(2) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermMedium
+            If ParameterValue(3) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong
             
             'Pattern Power
             nPower = ParameterValue(4)
@@ -184,9 +192,9 @@ Public Class CSystemPATFIB5
             End If
             
             'Pattern Terms
-            If ParameterValue(1) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm1
-            If ParameterValue(2) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm2
-            If ParameterValue(3) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.atTerm3
+            If ParameterValue(1) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermShort
+            If ParameterValue(2) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermMedium
+            If ParameterValue(3) Then nTerm = nTerm Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong
             
             'Pattern Power
             nPower = ParameterValue(4)

@@ -16,6 +16,14 @@ Public Class CSystemPATGAP5
 
     Dim moPattern As CPatternGap3
 
+    Public Sub New()
+        moPattern = New CPatternGap3
+        InitializeDescription("Gap Pattern 5", "PATGAP5", "Long at the close of the bar that completes a bullish gap, short at a bearish one, for one gap type or all (pattern code 0) of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
     ' DateTime  : 1/27/2015 02:02
@@ -117,8 +125,8 @@ Public Class CSystemPATGAP5
 
             'Run signal generator
             RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, nPower, _
-                       nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.atTerm1 Or _
-                       CPatternPlotManager.enuPatternTerm.atTerm2 Or CPatternPlotManager.enuPatternTerm.atTerm3)
+                       nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
+                       CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
             
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -175,8 +183,8 @@ Public Class CSystemPATGAP5
 
             'Run signal generator
             aPatternResults = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, _
-                                         nPower, nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.atTerm1 Or _
-                                         CPatternPlotManager.enuPatternTerm.atTerm2 Or CPatternPlotManager.enuPatternTerm.atTerm3)
+                                         nPower, nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
+                                         CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
             
             'Plot the system results
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)

@@ -13,6 +13,15 @@ Public Class CSystemPATHNS3
     
     Dim moPattern As CPatternHeadShoulders
 
+    Public Sub New()
+        moPattern = New CPatternHeadShoulders
+        InitializeDescription("Head and Shoulders Pattern 3", "PATHNS3", "Long when price crosses the neckline of an inverse head and shoulders, short at a head and shoulders top, with the settings of the pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish Neckline", "Bearish Neckline"})
+    End Sub
+
     '---------------------------------------------------------------------------------------
     ' Procedure : CreatePlot
     ' DateTime  : 1/27/2015 23:00
@@ -44,10 +53,10 @@ Public Class CSystemPATHNS3
             nSystemParams = 0
             ' Only editable pattern parameters consume a system parameter, in order. If pattern
             ' parameters 1 and 3 are not editable, system 0, 1 and 2 go to pattern 0, 2 and 4.
-            ' BitField parameters are copied as strings.
+            ' String parameters are copied as strings.
             For nParam = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(nParam) Then
-                    If moPattern.ParameterType(nParam) = enuParamType.BitField Then
+                    If moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(nParam) = ParameterValueString(nSystemParams)
                     Else
                         moPattern.ParameterValue(nParam) = ParameterValue(nSystemParams)
@@ -92,7 +101,7 @@ Public Class CSystemPATHNS3
             ' settings.
             For nParam = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(nParam) Then
-                    If moPattern.ParameterType(nParam) = enuParamType.BitField Then
+                    If moPattern.ParameterType(nParam) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(nParam) = ParameterValueString(nSystemParams)
                     Else
                         moPattern.ParameterValue(nParam) = ParameterValue(nSystemParams)

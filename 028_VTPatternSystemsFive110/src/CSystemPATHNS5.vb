@@ -13,6 +13,14 @@ Public Class CSystemPATHNS5
 
     Dim moPattern As CPatternHeadShoulders
 
+    Public Sub New()
+        moPattern = New CPatternHeadShoulders
+        InitializeDescription("Head and Shoulders Pattern 5", "PATHNS5", "Long when price crosses the neckline of an inverse head and shoulders, short at a head and shoulders top, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish Neckline", "Bearish Neckline"})
+    End Sub
+
     '---------------------------------------------------------------------------------------
     ' Procedure : AdvisorText
     ' DateTime  : 1/27/2015 23:00
@@ -107,8 +115,8 @@ Public Class CSystemPATHNS5
 
             'Run signal generator
             RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, nPower, _
-                       nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.atTerm1 Or _
-                       CPatternPlotManager.enuPatternTerm.atTerm2 Or CPatternPlotManager.enuPatternTerm.atTerm3)
+                       nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
+                       CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -159,8 +167,8 @@ Public Class CSystemPATHNS5
 
             'Run signal generator
             aPatternResults = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, _
-                                         nPower, nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.atTerm1 Or _
-                                         CPatternPlotManager.enuPatternTerm.atTerm2 Or CPatternPlotManager.enuPatternTerm.atTerm3)
+                                         nPower, nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
+                                         CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
 
             'Plot the system results
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)

@@ -16,6 +16,15 @@ Public Class CSystemPATSCL3
 
     Dim moPattern As CPatternScallops
 
+    Public Sub New()
+        moPattern = New CPatternScallops
+        InitializeDescription("Scallop Pattern 3", "PATSCL3", "Long when price breaks above the lip of an ascending scallop, short below that of a descending one, with the settings of the scallop pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
 
         Dim sNative As String = String.Empty
@@ -39,7 +48,7 @@ Public Class CSystemPATSCL3
             ' parameter 1 keeps its own value.
             For j = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(j) Then
-                    If moPattern.ParameterType(j) = enuParamType.ParamString Then
+                    If moPattern.ParameterType(j) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(j) = ParameterValueString(nParam)
                     Else
                         moPattern.ParameterValue(j) = Me.ParameterValue(nParam)
@@ -83,7 +92,7 @@ Public Class CSystemPATSCL3
             nParam = 0
             For I = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(I) Then
-                    If moPattern.ParameterType(I) = enuParamType.ParamString Then
+                    If moPattern.ParameterType(I) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(I) = ParameterValueString(nParam)
                     Else
                         moPattern.ParameterValue(I) = ParameterValue(nParam)

@@ -16,6 +16,14 @@ Public Class CSystemPATSCL5
 
     Dim moPattern As CPatternScallops
 
+    Public Sub New()
+        moPattern = New CPatternScallops
+        InitializeDescription("Scallop Pattern 5", "PATSCL5", "Long when price breaks above the lip of an ascending scallop, short below that of a descending one, for one scallop code or all (0) of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNative As String = String.Empty
@@ -89,7 +97,7 @@ Public Class CSystemPATSCL5
 
             ' Scans only the requested record range with no plot object and plotting off. The
             ' index window is fixed at 0 to 1000.
-            Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.ALL)
+            Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
 
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
@@ -131,7 +139,7 @@ Public Class CSystemPATSCL5
 
             ' Plotting scans every record, 0 to NumRec - 1, whatever range CreateSignals last
             ' used.
-            result = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.ALL)
+            result = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
 
             PlotSignals(result, oDP, oSignals, oIndicators, oPlot, True, moPattern)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)

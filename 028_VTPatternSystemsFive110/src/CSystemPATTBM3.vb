@@ -16,6 +16,15 @@ Public Class CSystemPATTBM3
 
     Dim moPattern As CPatternTopBottom
 
+    Public Sub New()
+        moPattern = New CPatternTopBottom
+        InitializeDescription("Tops and Bottoms Pattern 3", "PATTBM3", "Long when price confirms a double or triple bottom, short when it confirms a double or triple top, with the settings of the top/bottom pattern and a minimum pattern power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
+    End Sub
+
     Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
 
         Dim sNative As String = String.Empty
@@ -39,7 +48,7 @@ Public Class CSystemPATTBM3
             ' keep their own values.
             For j = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(j) Then
-                    If moPattern.ParameterType(j) = enuParamType.ParamString Then
+                    If moPattern.ParameterType(j) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(j) = ParameterValueString(nParam)
                     Else
                         moPattern.ParameterValue(j) = Me.ParameterValue(nParam)
@@ -80,7 +89,7 @@ Public Class CSystemPATTBM3
             nParam = 0
             For I = 0 To moPattern.NumParameters - 1
                 If moPattern.ParameterEditable(I) Then
-                    If moPattern.ParameterType(I) = enuParamType.ParamString Then
+                    If moPattern.ParameterType(I) = enuParamType.enuParamTypeString Then
                         moPattern.ParameterValueString(I) = ParameterValueString(nParam)
                     Else
                         moPattern.ParameterValue(I) = ParameterValue(nParam)

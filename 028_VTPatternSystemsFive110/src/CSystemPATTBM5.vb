@@ -16,6 +16,14 @@ Public Class CSystemPATTBM5
 
     Dim moPattern As CPatternTopBottom
 
+    Public Sub New()
+        moPattern = New CPatternTopBottom
+        InitializeDescription("Tops and Bottoms Pattern 5", "PATTBM5", "Long when price confirms a double or triple bottom, short when it confirms a double or triple top, for one top/bottom code or all (0) of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNative As String = String.Empty
@@ -89,7 +97,7 @@ Public Class CSystemPATTBM5
 
             ' Scans only the requested record range with no plot object and plotting off. The
             ' index window is fixed at 0 to 1000.
-            Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.ALL)
+            Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
 
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
@@ -131,7 +139,7 @@ Public Class CSystemPATTBM5
 
             ' Plotting scans every record, 0 to NumRec - 1, whatever range CreateSignals last
             ' used.
-            result = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.ALL)
+            result = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moPattern, ePower, nStartIndex, nEndIndex, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
 
             PlotSignals(result, oDP, oSignals, oIndicators, oPlot, True, moPattern)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)

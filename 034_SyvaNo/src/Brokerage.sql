@@ -41,4 +41,39 @@ CREATE TABLE [HistoricalNotifications] ([Brokerage] TEXT(255) COLLATE NOCASE, [A
     [SymbolType] INT, [Periodicity] INT, [Compression] INT, [Date] DATETIME,
     [ProfitStopLevel] DOUBLE, [LossStopLevel] DOUBLE, [Acknowledged] BIT);
 
+-- The brokerage engine's tables (088 VTBrokerageEngine110, 108 VTTradePlanEngine110). The
+-- database is of the last release its updates know (modDBUpdates.UpdateDB finds it current).
+CREATE TABLE [Version] ([Number] TEXT(50) COLLATE NOCASE);
+INSERT INTO [Version] VALUES ('2016 PR3D');
+
+-- The brokers the user set up (CBrokerSettings, frmBrokerageSettings); user and password are
+-- kept encrypted.
+CREATE TABLE [Brokers] ([Name] TEXT(255) COLLATE NOCASE NOT NULL, [Broker] TEXT(255) COLLATE NOCASE NOT NULL,
+    [UserID] TEXT(255) COLLATE NOCASE NOT NULL, [Password] TEXT(255) COLLATE NOCASE NOT NULL, [Default] BIT NOT NULL,
+    [Host] TEXT(255) COLLATE NOCASE, [Port] INT, [ClientID] INT, [Timeout] INT, [MaxLeverage] REAL,
+    [ForexSpotCode] TEXT(255) COLLATE NOCASE, [ForexContributor] TEXT(255) COLLATE NOCASE,
+    [PrimaryExchange] TEXT(255) COLLATE NOCASE, [DefaultCurrency] TEXT(255) COLLATE NOCASE,
+    PRIMARY KEY ([Name]));
+
+-- Each broker's trade plans (CTradePlanManager): one a symbol of an account, the plan itself in
+-- TradePlanData.
+CREATE TABLE [TradePlans] ([Brokerage] TEXT(255) COLLATE NOCASE, [AccountName] TEXT(255) COLLATE NOCASE,
+    [Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(50) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE,
+    [SymbolType] INT, [Periodicity] INT, [Compression] INT, [TPExchange] TEXT(50) COLLATE NOCASE, [Active] BIT,
+    [TradePlanData] LONGBLOB);
+
+-- Each broker's fulcrums (CFulcrumManager).
+CREATE TABLE [Fulcrums] ([FulcrumID] INTEGER PRIMARY KEY AUTOINCREMENT, [State] INT NOT NULL, [ArmedCondition] INT NOT NULL,
+    [ATRPeriods] INT NOT NULL, [Broker] TEXT(255) COLLATE NOCASE NOT NULL, [Symbol] TEXT(50) COLLATE NOCASE NOT NULL,
+    [Country] TEXT(50) COLLATE NOCASE NOT NULL, [Exchange] TEXT(50) COLLATE NOCASE NOT NULL, [SymbolType] INT NOT NULL,
+    [Periodicity] INT NOT NULL, [Compression] INT NOT NULL, [AccountName] TEXT(255) COLLATE NOCASE NOT NULL,
+    [AlwaysActive] BIT NOT NULL, [Date1] DATETIME NOT NULL, [Date2] DATETIME NOT NULL, [DateActivated] DATETIME NOT NULL,
+    [DateExpired] DATETIME NOT NULL, [FulcrumCushionActive] BIT NOT NULL, [FulcrumCushion] REAL NOT NULL,
+    [FulcrumCushionUnit] INT NOT NULL, [FulcrumUpperCushionLevel] REAL NOT NULL, [FulcrumLowerCushionLevel] REAL NOT NULL,
+    [FulcrumLevel] REAL NOT NULL, [PeriodsActive] INT NOT NULL, [PeriodsRemaining] INT NOT NULL, [Price1] REAL NOT NULL,
+    [Price2] REAL NOT NULL, [InitialQuantity] REAL NOT NULL, [TradeCondition] INT NOT NULL,
+    [TradePlan] TEXT(255) COLLATE NOCASE NOT NULL, [TradeRule] INT NOT NULL, [TradingCushionActive] BIT NOT NULL,
+    [TradingCushion] REAL NOT NULL, [TradingCushionUnit] INT NOT NULL, [TradingUpperCushionLevel] REAL NOT NULL,
+    [TradingLowerCushionLevel] REAL NOT NULL, [ReActivateCount] INT NOT NULL);
+
 COMMIT;

@@ -19,10 +19,19 @@ namespace VTPatternSystems110
     public class CSystemPATCAN : CSystemBase
     {
         /// <summary>
-        /// Never assigned in this class, so every call that uses it depends on it having been set
-        /// before these methods run.
+        /// The candle pattern, every candle pattern of CyvoVio, created with the system.
         /// </summary>
         private CPatternBase moPattern;
+
+        public CSystemPATCAN()
+        {
+            moPattern = new CPatternCandle();
+            InitializeDescription("Candle Pattern", "PATCAN", "Long at the close of the bar that completes a bullish candle pattern, short at a bearish one, for patterns of at least the given power.");
+            InitializeSystem(enuSystemClass.enuSystemClassPattern);
+            InitializeParameters(1, new string[] { "Pattern Power" }, new enuParamType[] { enuParamType.enuParamTypeInteger }, new float[] { (float)enuPatternPower.enuPatternPowerOff });
+            InitializeDisplaySettings(2, new string[] { "Bearish", "Bullish" });
+            InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(i => moPattern.get_MeasurementName(i)).ToArray());
+        }
 
         /// <summary>
         /// Always returns true, so the exception filter records the error for the Err object and

@@ -18,9 +18,20 @@ namespace VTPatternSystems110
     public class CSystemPATCON : CSystemBase
     {
         /// <summary>
-        /// Never assigned in this class, so it has to be set before these methods run.
+        /// The consolidation pattern, created with the system.
         /// </summary>
         private CPatternConsolidations moPattern;
+
+        public CSystemPATCON()
+        {
+            moPattern = new CPatternConsolidations();
+            InitializeDescription("Consolidation Pattern", "PATCON", "Long when price breaks a consolidation upward, short when it breaks one downward, with the settings of the consolidation pattern and a minimum pattern power.");
+            InitializeSystem(enuSystemClass.enuSystemClassPattern);
+            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null;
+            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault), asName, anType, afDefault);
+            InitializeDisplaySettings(3, new string[] { "Low Line", "High Line", "Anchor Line" });
+            InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(i => moPattern.get_MeasurementName(i)).ToArray());
+        }
 
         private static bool SetProjectError(Exception exc)
         {
@@ -108,7 +119,7 @@ NATIVE EXCEPTION INFO/STACK:
                     {
                         // List parameters go through the string value; all others go through the
                         // numeric value.
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }
@@ -158,7 +169,7 @@ NATIVE EXCEPTION INFO/STACK:
                 {
                     if (moPattern.get_ParameterEditable(i))
                     {
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }
@@ -200,7 +211,7 @@ NATIVE EXCEPTION INFO/STACK:
                 {
                     if (moPattern.get_ParameterEditable(i))
                     {
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }

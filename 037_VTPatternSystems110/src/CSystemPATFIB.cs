@@ -19,9 +19,20 @@ namespace VTPatternSystems110
     public class CSystemPATFIB : CSystemBase
     {
         /// <summary>
-        /// Never assigned in this class, so it has to be set before these methods run.
+        /// The Fibonacci retracement pattern, created with the system.
         /// </summary>
         private CPatternFibonacci moPattern;
+
+        public CSystemPATFIB()
+        {
+            moPattern = new CPatternFibonacci();
+            InitializeDescription("Fibonacci Retracement Pattern", "PATFIB", "Long when a close confirms a bullish Fibonacci retracement, short at a bearish one, with the settings of the retracement pattern and a minimum pattern power.");
+            InitializeSystem(enuSystemClass.enuSystemClassPattern);
+            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null;
+            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault), asName, anType, afDefault);
+            InitializeDisplaySettings(2, new string[] { "Bearish", "Bullish" });
+            InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(i => moPattern.get_MeasurementName(i)).ToArray());
+        }
 
         private static bool SetProjectError(Exception exc)
         {
@@ -107,7 +118,7 @@ NATIVE EXCEPTION INFO/STACK:
                     if (moPattern.get_ParameterEditable(i))
                     {
                         // List parameters are passed as strings; all others are passed as numbers.
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }
@@ -146,7 +157,7 @@ NATIVE EXCEPTION INFO/STACK:
                 {
                     if (moPattern.get_ParameterEditable(i))
                     {
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }
@@ -192,7 +203,7 @@ NATIVE EXCEPTION INFO/STACK:
                 {
                     if (moPattern.get_ParameterEditable(i))
                     {
-                        if (moPattern.get_ParameterType(i) == enuParamType.tList)
+                        if (moPattern.get_ParameterType(i) == enuParamType.enuParamTypeString)
                         {
                             moPattern.set_ParameterValueString(i, this.get_ParameterValueString(userParam));
                         }

@@ -92,7 +92,7 @@ Partial Public Class CPaperClient
                 Else
                     oPos.AggregateQuantity = oPos.AggregateQuantity + tTransaction.fQuantity
                     If mcolHistPositions.ContainsPosition(oPos.ManagerID) Then
-                        AddPosition(oPos)
+                        AddPosition(oPos, True, False)
                         nOpenPositions = nOpenPositions + oPos.Transactions.Length
                     End If
                 End If
@@ -120,7 +120,7 @@ Partial Public Class CPaperClient
                 Call mcolOpenPositions.AddPosition(oPosManager)
                 oPosition.ManagerID = oPosManager.ID
             End If
-            Call AddPosition(oPosition)
+            Call AddPosition(oPosition, True, False)
             nOpenPositions = nOpenPositions + 1
         End If
 
@@ -130,7 +130,7 @@ ProcExit:
 ProcError:
         ' Errors are logged and swallowed. Changes and counter updates made before the error stay
         ' in place.
-        Call LogError(Err, sPROCEDURE)
+        Call LogError(Err.GetException(), Err.Number, Err.Description, sPROCEDURE)
         Exit Sub
 
     End Sub
@@ -338,7 +338,7 @@ ProcError:
 
                 'Init and Add a position to the portfolio
                 oInitPortPosition = InitTestPosition("Test", "AA", False)
-                AddPosition(oInitPortPosition)
+                AddPosition(oInitPortPosition, True, False)
 
                 'Init and Add a command position to the portfolio
                 oInitPortPosition = InitTestPosition("Test", "DELL", True)

@@ -478,7 +478,7 @@ Partial Public Class CPaperClient
                             ' Real-chain options are priced through GetOptionPrice, with the
                             ' buy side chosen by the leg action. Other contracts use the
                             ' historical close at nRec when data exists.
-                            COrderUtils.GetOptionPrice(bIsMultiLegBuyOrder, oMultiLeg.Symbol, oOrder.Country, oOrder.Exchange, oMultiLeg.SymbolType, oOptionContract, , , , dOptionPrice, moDataManager)
+                            COrderUtils.GetOptionPrice(bIsMultiLegBuyOrder, oMultiLeg.Symbol, oOrder.Country, oOrder.Exchange, oMultiLeg.SymbolType, oOptionContract, 0, 0, 0, dOptionPrice, moDataManager)
                             oMultiLeg.LastPrice = dOptionPrice
                         Else
                             If oDP.NumRec > 0 Then
@@ -509,7 +509,7 @@ Partial Public Class CPaperClient
                 oOptionContract = oDP.OptionData.GetOptionContract(oOrder.Symbol)
                 If oOptionContract IsNot Nothing Then
                     If oOptionContract.Contract.IsFromRealChain Then
-                        COrderUtils.GetOptionPrice((oOrder.OrderAction = IOrder.enuOrderAction.enuBuy OrElse oOrder.OrderAction = IOrder.enuOrderAction.enuCover), oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, oOptionContract, , , , dOptionPrice, moDataManager)
+                        COrderUtils.GetOptionPrice((oOrder.OrderAction = IOrder.enuOrderAction.enuBuy OrElse oOrder.OrderAction = IOrder.enuOrderAction.enuCover), oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, oOptionContract, 0, 0, 0, dOptionPrice, moDataManager)
                         oOrder.LastPrice = dOptionPrice
                     Else
                         If oDP.NumRec > 0 Then

@@ -456,7 +456,7 @@ Partial Public Class CPaperClient
                             moOTUtility.GetSymbolInfo(sBuildSymbol, Me.Country, oResultSymbol)
                             If Not oResultSymbol Is Nothing Then
                                 'Now get the optionable object that represents our 'option chain'...
-                                oItem = goGlobals.goOptionsDataManager.LoadOptionable _
+                                oItem = goOptionsDataManager.LoadOptionable _
                                         (oResultSymbol.Symbol, _
                                          oResultSymbol.Country, _
                                          oResultSymbol.Exchange, _

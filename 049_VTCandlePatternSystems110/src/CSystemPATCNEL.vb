@@ -18,6 +18,15 @@ Public Class CSystemPATCNEL
     ''' </summary>
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleEL
+        InitializeDescription("Engulfing Lines Candle Pattern", "PATCNEL", "Long at the close of the bar that completes a bullish engulfing line, short at a bearish one, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
 #Region "     System Information"
 
     Public Overrides ReadOnly Property AdvisorText() As String

@@ -17,6 +17,15 @@ Public Class CSystemPATCNHAM
     '---------------------------------------------------------------------------
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleHAM
+        InitializeDescription("Harami Candle Pattern", "PATCNHAM", "Long at the close of the bar that completes a bullish harami, short at a bearish one, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
 #End Region
 
 #Region "     System Information"

@@ -17,6 +17,15 @@ Public Class CSystemPATCNHMR
     '---------------------------------------------------------------------------
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleHMR
+        InitializeDescription("Hammer/Hanging Man Candle Pattern", "PATCNHMR", "Long at the close of the bar that completes a hammer, short at a hanging man, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
 #End Region
 
 #Region "     System Information"

@@ -17,6 +17,15 @@ Public Class CSystemPATCNIHM
     '---------------------------------------------------------------------------
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleIHM
+        InitializeDescription("Inverted Hammer/Shooting Star Candle Pattern", "PATCNIHM", "Long at the close of the bar that completes an inverted hammer, short at a shooting star, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
 #End Region
 
 #Region "     System Information"

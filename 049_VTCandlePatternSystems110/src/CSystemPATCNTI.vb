@@ -13,6 +13,15 @@ Public Class CSystemPATCNTI
 
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleTI
+        InitializeDescription("Three Inside Candle Pattern", "PATCNTI", "Long at the close of the bar that completes a three inside up, short at a three inside down, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNativeStack As String = String.Empty

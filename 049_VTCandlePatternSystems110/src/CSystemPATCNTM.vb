@@ -13,6 +13,15 @@ Public Class CSystemPATCNTM
 
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleTM
+        InitializeDescription("Three Methods Candle Pattern", "PATCNTM", "Long at the close of the bar that completes a rising three methods, short at a falling three methods, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNativeStack As String = String.Empty

@@ -19,6 +19,15 @@ Public Class CSystemPATCNTSC
     ''' </summary>
     Dim moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleTSC
+        InitializeDescription("Three White Soldiers/Black Crows Candle Pattern", "PATCNTSC", "Long at the close of the bar that completes three white soldiers, short at three black crows, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sNativeInfo As String = String.Empty

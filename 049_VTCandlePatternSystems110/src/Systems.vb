@@ -14,6 +14,15 @@ Public Class CSystemPATCNKCK
     ''' </summary>
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleKCK
+        InitializeDescription("Kicking Candle Pattern", "PATCNKCK", "Long at the close of the bar that completes a bullish kicking, short at a bearish one, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sSource As String = String.Empty
@@ -127,6 +136,15 @@ Public Class CSystemPATCNMES
     ''' </summary>
     Private moPattern As CPatternBase
 
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleMES
+        InitializeDescription("Morning/Evening Star Candle Pattern", "PATCNMES", "Long at the close of the bar that completes a morning star, short at an evening star, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
+
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
             Dim sSource As String = String.Empty
@@ -220,6 +238,15 @@ Public Class CSystemPATCNPL
     ''' signal and measurement calls.
     ''' </summary>
     Private moPattern As CPatternBase
+
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandlePL
+        InitializeDescription("Piercing/Dark Cloud Cover Candle Pattern", "PATCNPL", "Long at the close of the bar that completes a piercing line, short at a dark cloud cover, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
@@ -315,6 +342,15 @@ Public Class CSystemPATCNSSS
     ''' signal and measurement calls.
     ''' </summary>
     Private moPattern As CPatternBase
+
+    Public Sub New()
+        moPattern = New CyvoVio.CPatternCandleSSS
+        InitializeDescription("Stick Sandwich/Side by Side White Lines Candle Pattern", "PATCNSSS", "Long at the close of the bar that completes a stick sandwich, short at side-by-side white lines, for patterns of at least the given power.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(1, New String() {"Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeInteger}, New Single() {enuPatternPower.enuPatternPowerOff})
+        InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
+        InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
+    End Sub
 
     Public Overrides ReadOnly Property AdvisorText() As String
         Get

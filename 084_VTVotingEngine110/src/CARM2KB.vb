@@ -148,14 +148,53 @@ Friend Class CARM2KB
 	End Structure
 	Private matKBUnit(,)() As TypeKBUnit
 
+	''' <summary>
+	''' One canned accuracy level of a knowledge base (or the custom one): the file and section it
+	''' was read from and the minimums a record must reach. CBlockARM2R2 fills these from the model
+	''' file and from its saved settings; KBLookupDisabled (-999) marks "no minimum".
+	''' </summary>
 	Public Structure TypeKBLookup
 
-		Public ReadOnly nMinAdvisor As Integer
-		Public ReadOnly nMinHits As Integer
-		Public ReadOnly fMinDeviation As Single
-		Public ReadOnly fMinRewardRisk As Single
+		Public sKBFile As String
+		Public sKBSection As String
+		Public nMinAdvisor As Integer
+		Public nMinHits As Integer
+		Public fMinDeviation As Single
+		Public fMinRewardRisk As Single
 
 	End Structure
+
+	''' <summary>
+	''' The canned accuracy levels of this knowledge base: the section names of its model file
+	''' that hold them (see CCannedARM), in name order. Empty until CCannedARM fills it.
+	''' </summary>
+	Public ReadOnly Property Sections As CSectionList
+		Get
+			Return moSections
+		End Get
+	End Property
+	Private ReadOnly moSections As New CSectionList
+
+	''' <summary>
+	''' Section names kept sorted (case-insensitively), read by position: GetLength(0) is the
+	''' count, GetKey(i) the i-th name.
+	''' </summary>
+	Public Class CSectionList
+		Private ReadOnly mcolNames As New Generic.SortedSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+		Public Sub Add(ByVal sName As String)
+			mcolNames.Add(sName)
+		End Sub
+
+		Public Function GetLength(ByVal nDimension As Integer) As Integer
+			If nDimension <> 0 Then Throw New IndexOutOfRangeException()
+			Return mcolNames.Count
+		End Function
+
+		Public Function GetKey(ByVal nIndex As Integer) As String
+			Return mcolNames.ElementAt(nIndex)
+		End Function
+	End Class
 
 	''' <summary>
 	''' Arrays are indexed by term first, then by pivot slot, and the caller must size them. Slot 0
@@ -163,9 +202,10 @@ Friend Class CARM2KB
 	''' </summary>
 	Public Class ARM2_PivotPoint
 
-		Public anFound() As Integer
-		Public anPoint(,) As Integer
-		Public anType(,) As Integer
+		' One row per term (short, medium, long); slots 0 to MAXNUM_PIVOTPOINT per row.
+		Public anFound(ZenveLor.enuTerm.enuTermLong) As Integer
+		Public anPoint(ZenveLor.enuTerm.enuTermLong, MAXNUM_PIVOTPOINT) As Integer
+		Public anType(ZenveLor.enuTerm.enuTermLong, MAXNUM_PIVOTPOINT) As Integer
 
 		Public Sub GetPivotPionts(ByVal nToday As Integer, ByVal nEnd As Integer, ByVal afClose() As Single, _
 				ByVal afHigh() As Single, ByVal afLow() As Single, ByRef anPPivots() As Integer, _

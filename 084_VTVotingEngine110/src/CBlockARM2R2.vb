@@ -585,10 +585,10 @@ Imports VelnoMex.CStrategyBlockUtils
 
             If mbInitialized Then Return
 
-            ' The "ARM2R" block must already be in gcolAllStrategyBlocks. If it is missing or
-            ' of another type, the cast fails, the error is logged, and nothing is
-            ' initialized.
-            obj = CType(gcolAllStrategyBlocks.Item("ARM2R"), CCannedARM)
+            ' The knowledge bases come from CCannedARM (the ARM2 files of the program folder),
+            ' loaded once per process. gcolAllStrategyBlocks holds block names and type names,
+            ' not objects, so they are not looked up there.
+            obj = CCannedARM.Instance
             moStocksKB = obj.StocksKnowledgeBase
             moFundsKB = obj.FundsKnowledgeBase
             moFuturesKB = obj.FuturesKnowledgeBase

@@ -498,6 +498,9 @@ Public Class CVotingEngineLib
     Public Sub Initialize()
         Dim sHandledException As String = String.Empty
         Try
+            ' The licence object (090's CSecurity) of this library, created here as the other
+            ' libraries create theirs; it grants only what the signed-in user is entitled to.
+            If goSecurity Is Nothing Then goSecurity = New CSecurity
             goSecurity.Initialize()
 
             Dim sThreadName As String

@@ -108,7 +108,7 @@ Friend Class frmBlockClassicConfirmation
         End Try
     End Sub
 
-    Private Sub ctlBlockSystemTesting1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub ctlBlockSystemTesting1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ctlBlockSystemTesting1.Click
         Dim sNStackTrace As String = String.Empty
         Try
             ctlBlockSystemTesting1.Select()

@@ -284,7 +284,7 @@ Public Module modSDK
                 If bAuthorize Then
 
                     iLicenseKey = oIndicator.LibraryID
-                    If Not goSecurity.AuthorizedSystem(iLicenseKey) Then
+                    If Not AuthorizedSystem(iLicenseKey) Then
                         If Not mcolPromptedForKey.Contains(iLicenseKey) Then
                             goSecurity.SystemsAuthorization(oLibrary, iLicenseKey, sPath)
                             mcolPromptedForKey.Add(iLicenseKey)
@@ -619,6 +619,19 @@ Public Module modSDK
 
     End Function
 
+    ''' <summary>
+    ''' The licence of a plug-in's library. 090's CSecurity.AuthorizedSystem answers only for a
+    ''' library its table holds (SystemsAuthorization adds it) and throws for one it was not asked
+    ''' about yet: such a library is not authorized, and the loader then asks for it.
+    ''' </summary>
+    Private Function AuthorizedSystem(ByVal nLibraryID As Integer) As Boolean
+        Try
+            Return goSecurity.AuthorizedSystem(nLibraryID)
+        Catch ex As IndexOutOfRangeException
+            Return False
+        End Try
+    End Function
+
     Private Function SDKAuthorized(ByVal sDir As String, ByVal sPath As String) As Boolean
 
         Dim oHandle As System.Runtime.Remoting.ObjectHandle
@@ -703,7 +716,7 @@ Public Module modSDK
 
                     If bAuthorize Then
                         iLicenseKey = oSystem.LibraryID
-                        If Not goSecurity.AuthorizedSystem(iLicenseKey) Then
+                        If Not AuthorizedSystem(iLicenseKey) Then
                             If Not mcolPromptedForKey.Contains(iLicenseKey) Then
                                 goSecurity.SystemsAuthorization(oLibrary, iLicenseKey, sPath)
                                 mcolPromptedForKey.Add(iLicenseKey)

@@ -296,7 +296,7 @@ Public Class CCtrlSignalWatch
     ''' interface or by late binding, but not through an IOTSignalWatch reference. The same holds
     ''' for every public member below that lacks Implements.
     ''' </summary>
-    Public ReadOnly Property CommandCount() As Integer
+    Public ReadOnly Property CommandCount() As Integer Implements IOTSignalWatch.CommandCount
 
         Get
 
@@ -315,7 +315,7 @@ Public Class CCtrlSignalWatch
     End Property
 
 
-    Public ReadOnly Property Compression() As Short
+    Public ReadOnly Property Compression() As Short Implements IOTSignalWatch.Compression
 
         Get
 
@@ -386,7 +386,7 @@ Public Class CCtrlSignalWatch
     ''' This is not on IOTSignalWatch. Its seven outputs are ByRef, and on the catch path nothing
     ''' assigns them. Each output therefore comes back holding whatever value the caller passed in.
     ''' </summary>
-    Function CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single, ByRef sChartTemplate As String) As Boolean
+    Function CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single, ByRef sChartTemplate As String) As Boolean Implements IOTSignalWatch.CurrentOrderDetails
 
         Dim sError As String = String.Empty
 
@@ -447,7 +447,7 @@ Public Class CCtrlSignalWatch
     ''' array would be handed back to the caller. The count nNumProfiles travels as a separate
     ''' argument from the array.
     ''' </summary>
-    Sub DisableFLFilter(ByVal nNumProfiles As Integer, ByRef asProfiles() As String)
+    Sub DisableFLFilter(ByVal nNumProfiles As Integer, ByRef asProfiles() As String) Implements IOTSignalWatch.DisableFLFilter
 
         Dim sError As String = String.Empty
 
@@ -495,7 +495,7 @@ Public Class CCtrlSignalWatch
     ''' This mirrors DisableFLFilter. It has the same count-plus-ByRef-array signature and is
     ''' likewise absent from IOTSignalWatch.
     ''' </summary>
-    Sub EnableFLFilter(ByVal nNumProfiles As Integer, ByRef asProfiles() As String)
+    Sub EnableFLFilter(ByVal nNumProfiles As Integer, ByRef asProfiles() As String) Implements IOTSignalWatch.EnableFLFilter
 
         Dim sError As String = String.Empty
 
@@ -524,7 +524,7 @@ Public Class CCtrlSignalWatch
     End Sub
 
 
-    Public Property FLList() As String
+    Public Property FLList() As String Implements IOTSignalWatch.FLList
 
         Get
 
@@ -560,7 +560,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Public Property FLSort() As String
+    Public Property FLSort() As String Implements IOTSignalWatch.FLSort
 
         Get
 
@@ -582,7 +582,7 @@ Public Class CCtrlSignalWatch
 
     End Property
 
-    Public Property FLVisible() As Boolean
+    Public Property FLVisible() As Boolean Implements IOTSignalWatch.FLVisible
 
         Get
 
@@ -637,7 +637,7 @@ Public Class CCtrlSignalWatch
 
     End Sub
 
-    Public ReadOnly Property GameProfileName() As String
+    Public ReadOnly Property GameProfileName() As String Implements IOTSignalWatch.GameProfileName
 
         Get
 
@@ -659,7 +659,7 @@ Public Class CCtrlSignalWatch
     ''' The Integer result and the two ByRef arrays are separate outputs. On the catch path the
     ''' result is 0 and both arrays keep the caller's values.
     ''' </summary>
-    Function GetAllStops(ByRef SasNames() As String, ByRef asProgIDs() As String) As Integer
+    Function GetAllStops(ByRef SasNames() As String, ByRef asProgIDs() As String) As Integer Implements IOTSignalWatch.GetAllStops
 
         Dim sError As String = String.Empty
 
@@ -677,7 +677,7 @@ Public Class CCtrlSignalWatch
     ''' tSettings is a ByRef structure, so COM marshals it in and out by value. A caller sees
     ''' changes only after the call returns.
     ''' </summary>
-    Function GetAnalyzeSettings(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean
+    Function GetAnalyzeSettings(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IOTSignalWatch.GetAnalyzeSettings
 
         Dim sError As String = String.Empty
 
@@ -730,7 +730,7 @@ Public Class CCtrlSignalWatch
     ''' This is a parameterized read-only property. COM and late-bound callers index it with both
     ''' sSymbol and sField, and the result is an Object, marshaled as a VARIANT.
     ''' </summary>
-    Public ReadOnly Property GetField(ByVal sSymbol As String, ByVal sField As String) As Object
+    Public ReadOnly Property GetField(ByVal sSymbol As String, ByVal sField As String) As Object Implements IOTSignalWatch.GetField
 
         Get
 
@@ -752,7 +752,7 @@ Public Class CCtrlSignalWatch
     ''' lNumLists and asLists are both ByRef outputs, so the count and the array can only disagree
     ''' if one of them is left unassigned.
     ''' </summary>
-    Sub GetFLLists(ByVal bEnabledOnly As Boolean, ByRef lNumLists As Integer, ByRef asLists() As String)
+    Sub GetFLLists(ByVal bEnabledOnly As Boolean, ByRef lNumLists As Integer, ByRef asLists() As String) Implements IOTSignalWatch.GetFLLists
 
         Dim sError As String = String.Empty
 
@@ -794,7 +794,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Sub GetListSymbols(ByVal sList As String, ByVal bFilter As Boolean, ByRef atSymbols() As ZenveLor.tSymbol, ByRef nNumSymbols As Integer)
+    Sub GetListSymbols(ByVal sList As String, ByVal bFilter As Boolean, ByRef atSymbols() As ZenveLor.tSymbol, ByRef nNumSymbols As Integer) Implements IOTSignalWatch.GetListSymbols
 
         Dim sError As String = String.Empty
 
@@ -830,7 +830,7 @@ Public Class CCtrlSignalWatch
     ''' All nine parameters are ByRef outputs: four arrays for the long side, four for the short
     ''' side, and the flag bSecondList. On the catch path none of them is assigned.
     ''' </summary>
-    Sub GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As enuSignals, ByRef anPatternsLong() As enuPatternDirection, ByRef asStrategiesLong() As String, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As enuSignals, ByRef anPatternsShort() As enuPatternDirection, ByRef asStrategiesShort() As String, ByRef bSecondList As Boolean)
+    Sub GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As enuSignals, ByRef anPatternsLong() As enuPatternDirection, ByRef asStrategiesLong() As String, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As enuSignals, ByRef anPatternsShort() As enuPatternDirection, ByRef asStrategiesShort() As String, ByRef bSecondList As Boolean) Implements IOTSignalWatch.GetCurrentSignalsAndPatterns
 
         Dim sError As String = String.Empty
 
@@ -904,7 +904,7 @@ Public Class CCtrlSignalWatch
     ''' anCompression is an Integer array here, while most other members take compression as a
     ''' single Short value.
     ''' </summary>
-    Function GetProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Integer, ByRef abAnalysis() As Boolean) As Integer
+    Function GetProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Integer, ByRef abAnalysis() As Boolean) As Integer Implements IOTSignalWatch.GetProfileTimeframes
 
         Dim sError As String = String.Empty
 
@@ -932,7 +932,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Function GetSimulationOrdersFromPortfolio(ByVal sAccountName As String, ByRef aoOrders() As ZenveLor.CEquityOrder) As Integer
+    Function GetSimulationOrdersFromPortfolio(ByVal sAccountName As String, ByRef aoOrders() As ZenveLor.CEquityOrder) As Integer Implements IOTSignalWatch.GetSimulationOrdersFromPortfolio
 
         Dim sError As String = String.Empty
 
@@ -960,7 +960,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Function GetSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tSymbolInfo As TypeSymbolInfo) As Boolean
+    Function GetSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tSymbolInfo As TypeSymbolInfo) As Boolean Implements IOTSignalWatch.GetSymbolInfo
 
         Dim sError As String = String.Empty
 
@@ -1021,7 +1021,7 @@ Public Class CCtrlSignalWatch
     ''' This property takes three index arguments in both Get and Set. A COM caller assigning a
     ''' value must supply sFile, sSection and sItem as well.
     ''' </summary>
-    Public Property IniFile(ByVal sFile As String, ByVal sSection As String, ByVal sItem As String) As String
+    Public Property IniFile(ByVal sFile As String, ByVal sSection As String, ByVal sItem As String) As String Implements IOTSignalWatch.IniFile
 
         Get
 
@@ -1043,7 +1043,7 @@ Public Class CCtrlSignalWatch
 
     End Property
 
-    Public ReadOnly Property Initialized() As Boolean
+    Public ReadOnly Property Initialized() As Boolean Implements IOTSignalWatch.Initialized
 
         Get
 
@@ -1093,7 +1093,7 @@ Public Class CCtrlSignalWatch
     ''' This is a parameterized read-only Date property. Late-bound callers pass sSymbol,
     ''' nPeriodicity and nCompression as index arguments.
     ''' </summary>
-    Public ReadOnly Property LastDPDate(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
+    Public ReadOnly Property LastDPDate(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date Implements IOTSignalWatch.LastDPDate
 
         Get
 
@@ -1116,7 +1116,7 @@ Public Class CCtrlSignalWatch
     ''' anPeriodicities and anCompressions are ByRef arrays, and the Integer result is returned
     ''' separately from them.
     ''' </summary>
-    Function LoadedPCs(ByRef anPeriodicities() As enuPeriodicity, ByRef anCompressions() As Short) As Integer
+    Function LoadedPCs(ByRef anPeriodicities() As enuPeriodicity, ByRef anCompressions() As Short) As Integer Implements IOTSignalWatch.LoadedPCs
 
         Dim sError As String = String.Empty
 
@@ -1134,7 +1134,7 @@ Public Class CCtrlSignalWatch
     ''' oWindow is ByRef, so the callee may replace the caller's IWindowInfo reference rather than
     ''' only fill it in. MainWindowDetails has the same shape.
     ''' </summary>
-    Sub MainChartDetails(ByRef oWindow As IWindowInfo)
+    Sub MainChartDetails(ByRef oWindow As IWindowInfo) Implements IOTSignalWatch.MainChartDetails
 
         Dim sError As String = String.Empty
 
@@ -1163,7 +1163,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Sub MainWindowDetails(ByRef oWindow As IWindowInfo)
+    Sub MainWindowDetails(ByRef oWindow As IWindowInfo) Implements IOTSignalWatch.MainWindowDetails
 
         Dim sError As String = String.Empty
 
@@ -1192,7 +1192,7 @@ Public Class CCtrlSignalWatch
     End Function
 
 
-    Public Property Mode() As enuMode
+    Public Property Mode() As enuMode Implements IOTSignalWatch.Mode
 
         Get
 
@@ -1215,7 +1215,7 @@ Public Class CCtrlSignalWatch
     End Property
 
 
-    Public ReadOnly Property NewLabProfileName() As String
+    Public ReadOnly Property NewLabProfileName() As String Implements IOTSignalWatch.NewLabProfileName
 
         Get
 
@@ -1295,7 +1295,7 @@ Public Class CCtrlSignalWatch
     End Sub
 
 
-    Public ReadOnly Property Periodicity() As enuPeriodicity
+    Public ReadOnly Property Periodicity() As enuPeriodicity Implements IOTSignalWatch.Periodicity
 
         Get
 
@@ -1355,7 +1355,7 @@ Public Class CCtrlSignalWatch
 
     End Function
 
-    Public ReadOnly Property ProfileDate() As Date
+    Public ReadOnly Property ProfileDate() As Date Implements IOTSignalWatch.ProfileDate
 
         Get
 
@@ -1374,7 +1374,7 @@ Public Class CCtrlSignalWatch
     End Property
 
 
-    Public ReadOnly Property ProfileName() As String
+    Public ReadOnly Property ProfileName() As String Implements IOTSignalWatch.ProfileName
 
         Get
 
@@ -1523,7 +1523,7 @@ Public Class CCtrlSignalWatch
     ''' This takes four enuCheckState values from IOTSignalWatch alongside a ByRef profile array. It
     ''' is reachable only through the class interface because it has no Implements clause.
     ''' </summary>
-    Sub RunAutoMode(ByVal nNumProfiles As Integer, ByRef asProfiles() As String, ByVal nCollectData As IOTSignalWatch.enuCheckState, ByVal nUpdatePortfolio As IOTSignalWatch.enuCheckState, ByVal nAnalyze As IOTSignalWatch.enuCheckState, ByVal nOptionAsNeeded As IOTSignalWatch.enuCheckState)
+    Sub RunAutoMode(ByVal nNumProfiles As Integer, ByRef asProfiles() As String, ByVal nCollectData As IOTSignalWatch.enuCheckState, ByVal nUpdatePortfolio As IOTSignalWatch.enuCheckState, ByVal nAnalyze As IOTSignalWatch.enuCheckState, ByVal nOptionAsNeeded As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.RunAutoMode
 
         Dim sError As String = String.Empty
 
@@ -1731,7 +1731,7 @@ Public Class CCtrlSignalWatch
     End Sub
 
 
-    Public Property Strategy() As String
+    Public Property Strategy() As String Implements IOTSignalWatch.Strategy
 
         Get
 

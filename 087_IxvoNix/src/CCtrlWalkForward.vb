@@ -15,7 +15,7 @@ Public Class CCtrlWalkForward
 
     Private Const MODULE_NAME As String = "CCtrlWalkForward"
 
-    Public Sub VTStatus(ByRef bInitialized As Boolean, ByRef bExiting As Boolean)
+    Public Sub VTStatus(ByRef bInitialized As Boolean, ByRef bExiting As Boolean) Implements IVTWalkForward.VTStatus
         Const PROCEDURE_NAME As String = "VTStatus"
         Dim sNativeExceptionInfo As String = String.Empty
         Try
@@ -47,7 +47,7 @@ Public Class CCtrlWalkForward
         End Try
     End Sub
 
-    Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean
+    Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTWalkForward.RunSmokeTest
         Const PROCEDURE_NAME As String = "RunSmokeTest"
         Dim sNativeExceptionInfo As String = String.Empty
 
@@ -62,7 +62,7 @@ Public Class CCtrlWalkForward
         End Try
     End Function
 
-    Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean
+    Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTWalkForward.RunFullTest
         Const PROCEDURE_NAME As String = "RunFullTest"
         Dim sNativeExceptionInfo As String = String.Empty
 

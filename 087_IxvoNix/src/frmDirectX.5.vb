@@ -28,7 +28,7 @@ Partial Public Class frmDirectX
         ' describes the fault where it happened. If the filter returns False, the exception is not
         ' caught here and goes on to whatever raised the Click event.
         Try
-            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.ThisGroup)
+            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.enuCurrentGroup)
         Catch exception As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
             ' Inside a VB Catch, Err is loaded from the caught exception, so Err.Number and
             ' Err.Description describe this same failure. The logged text is the managed stack
@@ -43,7 +43,7 @@ Partial Public Class frmDirectX
     Private Sub mnuPopupPasteSymbolsNewGroup_Click(sender As Object, e As EventArgs) Handles mnuPopupPasteSymbolsNewGroup.Click
         Dim strNativeInfo As String = String.Empty
         Try
-            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.NewGroup)
+            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.enuNewGroup)
         Catch exception As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, True)
         End Try
@@ -55,7 +55,7 @@ Partial Public Class frmDirectX
     Private Sub mnuPopupPasteSymbolsAutoGroup_Click(sender As Object, e As EventArgs) Handles mnuPopupPasteSymbolsAutoGroup.Click
         Dim strNativeInfo As String = String.Empty
         Try
-            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.AutoGroup)
+            modMain.goConverted.mnuPopupFLPasteSymbolsClick(ZenveLor.IVTMDIMain.enuPasteSymbolsAction.enuAutoGroup)
         Catch exception As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
             LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeInfo, True)
         End Try

@@ -246,21 +246,21 @@ Partial Public Class mdiMain
             ' vbArrowHourglass and SizeAll as vbSizeAll. vbHourglass and vbSizePointer are never
             ' returned, so a set-then-get round trip does not always give back the same value.
             Select Case Me.Cursor
-                Case Cursors.Arrow : Return enuMousePointers.vbArrow
-                Case Cursors.WaitCursor : Return enuMousePointers.vbArrowHourglass
-                Case Cursors.Cross : Return enuMousePointers.vbCrosshair
-                Case Cursors.Default : Return enuMousePointers.vbDefault
-                Case Cursors.WaitCursor : Return enuMousePointers.vbHourglass
-                Case Cursors.IBeam : Return enuMousePointers.vbIbeam
-                Case Cursors.No : Return enuMousePointers.vbNoDrop
-                Case Cursors.SizeAll : Return enuMousePointers.vbSizeAll
-                Case Cursors.SizeNESW : Return enuMousePointers.vbSizeNESW
-                Case Cursors.SizeNS : Return enuMousePointers.vbSizeNS
-                Case Cursors.SizeNWSE : Return enuMousePointers.vbSizeNWSE
-                Case Cursors.SizeAll : Return enuMousePointers.vbSizePointer
-                Case Cursors.SizeWE : Return enuMousePointers.vbSizeWE
-                Case Cursors.UpArrow : Return enuMousePointers.vbUpArrow
-                Case Else : Return enuMousePointers.vbCustom
+                Case Cursors.Arrow : Return enuMousePointers.enuArrow
+                Case Cursors.WaitCursor : Return enuMousePointers.enuArrowHourGlass
+                Case Cursors.Cross : Return enuMousePointers.enuCrossHair
+                Case Cursors.Default : Return enuMousePointers.enuDefault
+                Case Cursors.WaitCursor : Return enuMousePointers.enuHourGlass
+                Case Cursors.IBeam : Return enuMousePointers.enuIBeam
+                Case Cursors.No : Return enuMousePointers.enuNoDrop
+                Case Cursors.SizeAll : Return enuMousePointers.enuSizeAll
+                Case Cursors.SizeNESW : Return enuMousePointers.enuSizeNESW
+                Case Cursors.SizeNS : Return enuMousePointers.enuSizeNS
+                Case Cursors.SizeNWSE : Return enuMousePointers.enuSizeNWSE
+                Case Cursors.SizeAll : Return enuMousePointers.enuSizePointer
+                Case Cursors.SizeWE : Return enuMousePointers.enuSizeWE
+                Case Cursors.UpArrow : Return enuMousePointers.enuUpArrow
+                Case Else : Return enuMousePointers.enuCustom
             End Select
 
         End Get
@@ -269,23 +269,23 @@ Partial Public Class mdiMain
             ' vbCustom and vbIconPointer leave the cursor as it was. vbArrowQuestion falls back to
             ' the plain arrow. Any value not listed also leaves the cursor unchanged.
             Select Case value
-                Case enuMousePointers.vbCustom
-                Case enuMousePointers.vbIconPointer
-                Case enuMousePointers.vbArrow : Me.Cursor = Cursors.Arrow
-                Case enuMousePointers.vbArrowHourglass : Me.Cursor = Cursors.WaitCursor
-                Case enuMousePointers.vbArrowQuestion : Me.Cursor = Cursors.Arrow
-                Case enuMousePointers.vbCrosshair : Me.Cursor = Cursors.Cross
-                Case enuMousePointers.vbDefault : Me.Cursor = Cursors.Default
-                Case enuMousePointers.vbHourglass : Me.Cursor = Cursors.WaitCursor
-                Case enuMousePointers.vbIbeam : Me.Cursor = Cursors.IBeam
-                Case enuMousePointers.vbNoDrop : Me.Cursor = Cursors.No
-                Case enuMousePointers.vbSizeAll : Me.Cursor = Cursors.SizeAll
-                Case enuMousePointers.vbSizeNESW : Me.Cursor = Cursors.SizeNESW
-                Case enuMousePointers.vbSizeNS : Me.Cursor = Cursors.SizeNS
-                Case enuMousePointers.vbSizeNWSE : Me.Cursor = Cursors.SizeNWSE
-                Case enuMousePointers.vbSizePointer : Me.Cursor = Cursors.SizeAll
-                Case enuMousePointers.vbSizeWE : Me.Cursor = Cursors.SizeWE
-                Case enuMousePointers.vbUpArrow : Me.Cursor = Cursors.UpArrow
+                Case enuMousePointers.enuCustom
+                Case enuMousePointers.enuIconPointer
+                Case enuMousePointers.enuArrow : Me.Cursor = Cursors.Arrow
+                Case enuMousePointers.enuArrowHourGlass : Me.Cursor = Cursors.WaitCursor
+                Case enuMousePointers.enuArrowQuestion : Me.Cursor = Cursors.Arrow
+                Case enuMousePointers.enuCrossHair : Me.Cursor = Cursors.Cross
+                Case enuMousePointers.enuDefault : Me.Cursor = Cursors.Default
+                Case enuMousePointers.enuHourGlass : Me.Cursor = Cursors.WaitCursor
+                Case enuMousePointers.enuIBeam : Me.Cursor = Cursors.IBeam
+                Case enuMousePointers.enuNoDrop : Me.Cursor = Cursors.No
+                Case enuMousePointers.enuSizeAll : Me.Cursor = Cursors.SizeAll
+                Case enuMousePointers.enuSizeNESW : Me.Cursor = Cursors.SizeNESW
+                Case enuMousePointers.enuSizeNS : Me.Cursor = Cursors.SizeNS
+                Case enuMousePointers.enuSizeNWSE : Me.Cursor = Cursors.SizeNWSE
+                Case enuMousePointers.enuSizePointer : Me.Cursor = Cursors.SizeAll
+                Case enuMousePointers.enuSizeWE : Me.Cursor = Cursors.SizeWE
+                Case enuMousePointers.enuUpArrow : Me.Cursor = Cursors.UpArrow
             End Select
 
             ' Assigning Cursor.Current shows the new pointer at once, instead of waiting for the

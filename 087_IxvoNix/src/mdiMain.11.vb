@@ -342,7 +342,7 @@ Partial Public Class mdiMain
             ' The next path is read at the end of the pass, so pass nFrom checks entry nFrom - 1,
             ' and entry 0 is the current profile. For example, NumFileList = 3 gives four passes:
             ' the profile, then entries 1, 2 and 3. The read after the last pass is never used.
-            sMRUPath = goGlobals.goIni.LoadData(INI_SECT_RECENTFILES, nFrom, "")
+            sMRUPath = goGlobals.goIni.LoadData(INI_SECT_RECENTFILES, CStr(nFrom), "")
         Next nFrom
 
         mnuFileOpenSeparatorPre.Visible = nFileCount >= 1
@@ -350,7 +350,7 @@ Partial Public Class mdiMain
         'Update the .Ini listing
         goGlobals.goIni.SaveData(INI_SECT_RECENTFILES, "NumFileList", nFileCount)
         For nTo = 1 To nFileCount
-            goGlobals.goIni.SaveData(INI_SECT_RECENTFILES, nTo, asFileList(nTo))
+            goGlobals.goIni.SaveData(INI_SECT_RECENTFILES, CStr(nTo), asFileList(nTo))
         Next nTo
 
     End Sub

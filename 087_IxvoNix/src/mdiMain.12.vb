@@ -269,7 +269,7 @@ Partial Public Class mdiMain
             Dim lIndex As Integer
 
             ' Profile mode is any mode other than LABMODE.
-            Dim bProfileMode As Boolean = (goGlobals.Mode <> enuMode.LABMODE)
+            Dim bProfileMode As Boolean = (goGlobals.Mode <> enuMode.LAB_MODE)
 
             Me.mnuFileNew.Enabled = bProfileMode
             Me.mnuFileDelete.Enabled = bProfileMode
@@ -286,20 +286,20 @@ Partial Public Class mdiMain
             Next lIndex
 
             ' The symbol list needs a loaded world as well as profile mode.
-            Me.mnuEditSymbolList.Enabled = Not goWorld Is Nothing AndAlso goGlobals.Mode <> enuMode.LABMODE
+            Me.mnuEditSymbolList.Enabled = Not goWorld Is Nothing AndAlso goGlobals.Mode <> enuMode.LAB_MODE
             ' Broker settings are always shown; only their enabled state depends on the mode.
             Me.mnuEditBrokerSettings.Visible = True
 
-            Me.mnuEditPatterns.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuEditSetups.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuEditToDoList.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuEditTransform.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuExchangeEdit.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuHolidayEdit.Enabled = goGlobals.Mode <> enuMode.LABMODE
-            Me.mnuEditBrokerSettings.Enabled = goGlobals.Mode <> enuMode.LABMODE
+            Me.mnuEditPatterns.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuEditSetups.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuEditToDoList.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuEditTransform.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuExchangeEdit.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuHolidayEdit.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
+            Me.mnuEditBrokerSettings.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
             ' VBA editing stays enabled in every mode.
             Me.mnuEditVBA.Enabled = True
-            Me.mnuEditVotePCs.Enabled = goGlobals.Mode <> enuMode.LABMODE
+            Me.mnuEditVotePCs.Enabled = goGlobals.Mode <> enuMode.LAB_MODE
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -505,7 +505,7 @@ Partial Public Class mdiMain
         Dim sExceptionInfo As String = String.Empty
         Try
 
-            goConverted.DrawCommand(enuDrawCommand.SupportResistance)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawSupport)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -517,8 +517,8 @@ Partial Public Class mdiMain
         Dim sExceptionInfo As String = String.Empty
         Try
 
-            ' enuDrawCommand.None ends any drawing tool and returns to the pointer.
-            goConverted.DrawCommand(enuDrawCommand.None)
+            ' enuDrawCommand.enuDrawPointer ends any drawing tool and returns to the pointer.
+            goConverted.DrawCommand(enuDrawCommand.enuDrawPointer)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -533,7 +533,7 @@ Partial Public Class mdiMain
             ' The trendline dropdown takes the image of the last chosen line type, so it shows the
             ' active tool.
             Me.ToolStripDropDownButtonTrendlines.Image = ToolStripMenuItemDrawSegment.Image
-            goConverted.DrawCommand(enuDrawCommand.Segment)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawSegment)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -546,7 +546,7 @@ Partial Public Class mdiMain
         Try
 
             Me.ToolStripDropDownButtonTrendlines.Image = ToolStripMenuItemDrawRay.Image
-            goConverted.DrawCommand(enuDrawCommand.Ray)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawRay)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -559,7 +559,7 @@ Partial Public Class mdiMain
         Try
 
             Me.ToolStripDropDownButtonTrendlines.Image = ToolStripMenuItemDrawLine.Image
-            goConverted.DrawCommand(enuDrawCommand.Line)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawLine)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -567,11 +567,11 @@ Partial Public Class mdiMain
         End Try
     End Sub
 
-    Private Sub ToolStripButtonDrawAlert_Click(sender As Object, e As EventArgs)
+    Private Sub ToolStripButtonDrawAlert_Click(sender As Object, e As EventArgs) Handles ToolStripDropDownButtonAlerts.Click
         Dim sExceptionInfo As String = String.Empty
         Try
 
-            goConverted.DrawCommand(enuDrawCommand.AlertLine)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawAlert)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -586,7 +586,7 @@ Partial Public Class mdiMain
             ' Eights and Fibonacci share one dropdown, whose image shows whichever was picked
             ' last.
             Me.ToolStripDropDownButtonDrawEights.Image = ToolStripMenuItemDrawEights.Image
-            goConverted.DrawCommand(enuDrawCommand.GannEights)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawEights)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
@@ -601,7 +601,7 @@ Partial Public Class mdiMain
             ' The image is set before the draw command, so the dropdown changes even if the
             ' command fails.
             Me.ToolStripDropDownButtonDrawEights.Image = ToolStripMenuItemDrawFibonacci.Image
-            goConverted.DrawCommand(enuDrawCommand.Fibonacci)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawFibonacciRetracement)
 
         Catch exp As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)

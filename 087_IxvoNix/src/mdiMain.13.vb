@@ -39,7 +39,7 @@ Partial Public Class mdiMain
         ' describes the thrown exception. When the filter returns False, this Catch is skipped and
         ' the exception travels on to the caller.
         Try
-            goConverted.DrawCommand(enuDrawCommand.RewardRiskProfile)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawRewardRisk)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -63,7 +63,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.Text)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawText)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -83,7 +83,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.LineLong)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawLongSignal)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -99,7 +99,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.LineShort)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawShortSignal)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -118,7 +118,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.ReinforcingLineLong)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawReinforcingLongSignal)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -138,7 +138,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.ReinforcingLineShort)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawReinforcingShortSignal)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -161,7 +161,7 @@ Partial Public Class mdiMain
             ' The image is set before DrawCommand runs. If DrawCommand throws, the button keeps
             ' the new image and the failure is only logged.
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawAndrewPitchfork.Image
-            goConverted.DrawCommand(enuDrawCommand.AndrewPitchfork)
+            goConverted.DrawCommand(enuDrawCommand.enuPitchfork)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -181,7 +181,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawCycleLines.Image
-            goConverted.DrawCommand(enuDrawCommand.CycleLine)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawCycleLines)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -198,7 +198,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawCycleLines.Image
-            goConverted.DrawCommand(enuDrawCommand.FibonacciArc)
+            goConverted.DrawCommand(enuDrawCommand.enuFibonacciArc)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -219,7 +219,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawFibonacciExtensions.Image
-            goConverted.DrawCommand(enuDrawCommand.FibonacciExtensions)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawFibonacciExt)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -239,7 +239,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawGannFan.Image
-            goConverted.DrawCommand(enuDrawCommand.GannFan)
+            goConverted.DrawCommand(enuDrawCommand.enuGannFan)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -259,7 +259,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawRaffRegression.Image
-            goConverted.DrawCommand(enuDrawCommand.RaffRegression)
+            goConverted.DrawCommand(enuDrawCommand.enuRegressionChannel)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -279,7 +279,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedOne.Image = Me.ToolStripMenuItemDrawTironeLevels.Image
-            goConverted.DrawCommand(enuDrawCommand.TironeLevels)
+            goConverted.DrawCommand(enuDrawCommand.enuTironeLevels)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -302,7 +302,7 @@ Partial Public Class mdiMain
             ' As in the first group, the image changes before the command and stays changed if the
             ' command fails.
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawArc.Image
-            goConverted.DrawCommand(enuDrawCommand.Arc)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawArc)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -322,7 +322,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawArrow.Image
-            goConverted.DrawCommand(enuDrawCommand.Arrow)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawArrow)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -342,7 +342,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawElipse.Image
-            goConverted.DrawCommand(enuDrawCommand.Elipse)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawEllipse)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -362,7 +362,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawParallelLines.Image
-            goConverted.DrawCommand(enuDrawCommand.ParallelLine)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawParallelLines)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -382,7 +382,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawRectangle.Image
-            goConverted.DrawCommand(enuDrawCommand.Rectangle)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawRectangle)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -402,7 +402,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonDrawEnhancedTwo.Image = Me.ToolStripMenuItemDrawVLine.Image
-            goConverted.DrawCommand(enuDrawCommand.VerticalLine)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawVLine)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -421,7 +421,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.Fulcrum)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawFulcrum)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -440,7 +440,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.OptionFinderProfitTarget)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawTarget)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -460,7 +460,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.OptionFiNinderDoubleBoundaries)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawInRange)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -480,7 +480,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawCommand(enuDrawCommand.DoubleRanges)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawOutRange)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -506,7 +506,7 @@ Partial Public Class mdiMain
         Try
             ' The image is set before the command, so it stays changed if DrawCommand throws.
             Me.ToolStripDropDownButtonAlerts.Image = Me.ToolStripMenuItemDrawTrendlineAlert.Image
-            goConverted.DrawCommand(enuDrawCommand.TrendAlert)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawTrendlineAlert)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -527,7 +527,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonAlerts.Image = Me.ToolStripMenuItemDrawSupResAlert.Image
-            goConverted.DrawCommand(enuDrawCommand.SuppResAlert)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawSupResAlert)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -548,7 +548,7 @@ Partial Public Class mdiMain
 
         Try
             Me.ToolStripDropDownButtonAlerts.Image = Me.ToolStripMenuItemDrawEightsAlert.Image
-            goConverted.DrawCommand(enuDrawCommand.EightsAxis)
+            goConverted.DrawCommand(enuDrawCommand.enuDrawEightsAlert)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -590,7 +590,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawDynamicTarget(enuTargetMode.LeftToRightUp)
+            goConverted.DrawDynamicTarget(enuTargetMode.enuLong)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -609,7 +609,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawDynamicTarget(enuTargetMode.RightToLeftDown)
+            goConverted.DrawDynamicTarget(enuTargetMode.enuShort)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -620,7 +620,7 @@ Partial Public Class mdiMain
 
     End Sub
     ''' <summary>
-    ''' This passes enuTargetMode.Auto through the same call as the long and short buttons.
+    ''' This passes enuTargetMode.enuAuto through the same call as the long and short buttons.
     ''' </summary>
     Private Sub ToolStripButtonDynamicProfitAutoTarget_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonDynamicProfitAutoTarget.Click
         Const PROCEDURE_NAME As String = "ToolStripButtonDynamicProfitAutoTarget_Click"
@@ -628,7 +628,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawDynamicTarget(enuTargetMode.Auto)
+            goConverted.DrawDynamicTarget(enuTargetMode.enuAuto)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 
@@ -639,7 +639,7 @@ Partial Public Class mdiMain
 
     End Sub
     ''' <summary>
-    ''' This passes enuTargetMode.None through the same DrawDynamicTarget call, so all four target
+    ''' This passes enuTargetMode.enuNone through the same DrawDynamicTarget call, so all four target
     ''' buttons share one entry point.
     ''' </summary>
     Private Sub ToolStripButtonDynamicProfitNone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonDynamicProfitNone.Click
@@ -648,7 +648,7 @@ Partial Public Class mdiMain
         Dim sNative As String = String.Empty
 
         Try
-            goConverted.DrawDynamicTarget(enuTargetMode.None)
+            goConverted.DrawDynamicTarget(enuTargetMode.enuNone)
 
         Catch myException As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
 

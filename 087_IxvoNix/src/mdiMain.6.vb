@@ -8,7 +8,7 @@ Imports VelnoMex.modUtilityMain
 Imports IxvoNix.modMain
 
 Partial Public Class mdiMain
-	Inherits CyraLia.frmDirectX
+	Inherits frmDirectX
 
     ''' <summary>
     ''' This method has no Handles clause, so it runs only where it is added as a handler. It does

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports ZenveLor
 Imports VelnoMex
 ''' <summary>
@@ -41,7 +41,7 @@ Friend Class CAlertData
 
         ' Status is stored as the integer value of the enum. Rows whose Status is null are not
         ' matched and stay in the table.
-        sCommand = "Delete From Alerts Where [Status] = " & CInt(IAlertManager.enuAlertStatus.AlertInactive)
+        sCommand = "Delete From Alerts Where [Status] = " & CInt(IAlertManager.enuAlertStatus.Alert_Expired)
         OleDbCommand = New OleDbCommand(sCommand, moConn)
         OleDbCommand.ExecuteNonQuery()
         OleDbCommand.Dispose()
@@ -291,18 +291,18 @@ Friend Class CAlertData
         oAlert.Symbol = CStr(modDBUtils.ScreenForNull(drAlert("Symbol"), String.Empty))
         oAlert.Country = CStr(modDBUtils.ScreenForNull(drAlert("Country"), String.Empty))
         oAlert.Exchange = CStr(modDBUtils.ScreenForNull(drAlert("Exchange"), String.Empty))
-        oAlert.SymbolType = CType(modDBUtils.ScreenForNull(drAlert("SymbolType"), enuSymbolType.MUTUALFUND), enuSymbolType)
+        oAlert.SymbolType = CType(modDBUtils.ScreenForNull(drAlert("SymbolType"), enuSymbolType.enuSymbolTypeFund), enuSymbolType)
         oAlert.Limit = CSng(modDBUtils.ScreenForNull(drAlert("Limit"), 0F))
         oAlert.DirectionBelow = CBool(modDBUtils.ScreenForNull(drAlert("Direction_Below"), False))
-        oAlert.RTField = CType(modDBUtils.ScreenForNull(drAlert("RTField"), ZenveLor.IAlertManager.enuAlertType.AlertTypeUndefined), ZenveLor.IAlertManager.enuAlertType)
-        oAlert.Status = CType(modDBUtils.ScreenForNull(drAlert("Status"), ZenveLor.IAlertManager.enuAlertStatus.AlertInactive), IAlertManager.enuAlertStatus)
+        oAlert.RTField = CType(modDBUtils.ScreenForNull(drAlert("RTField"), ZenveLor.IAlertManager.enuAlertType.ALERT_Undefined), ZenveLor.IAlertManager.enuAlertType)
+        oAlert.Status = CType(modDBUtils.ScreenForNull(drAlert("Status"), ZenveLor.IAlertManager.enuAlertStatus.Alert_Expired), IAlertManager.enuAlertStatus)
         oAlert.GTC = CBool(modDBUtils.ScreenForNull(drAlert("GTC"), False))
         oAlert.DateCreated = CDate(modDBUtils.ScreenForNull(drAlert("DateCreated"), #1/1/1970#))
         oAlert.AlertType = CInt(modDBUtils.ScreenForNull(drAlert("AlertType"), 0))
         oAlert.WAVPath = CStr(modDBUtils.ScreenForNull(drAlert("WAVPath"), ""))
         oAlert.DateHit = CDate(modDBUtils.ScreenForNull(drAlert("DateHit"), #1/1/1970#))
         oAlert.RTValueHit = CSng(modDBUtils.ScreenForNull(drAlert("RTValueHit"), 0.0F))
-        oAlert.Periodicity = CType(modDBUtils.ScreenForNull(drAlert("Periodicity"), ZenveLor.enuPeriodicity.Invalid), ZenveLor.enuPeriodicity)
+        oAlert.Periodicity = CType(modDBUtils.ScreenForNull(drAlert("Periodicity"), ZenveLor.enuPeriodicity.enuPeriodInvalid), ZenveLor.enuPeriodicity)
         oAlert.Compression = CShort(drAlert("Compression"))
         oAlert.Trendline = CBool(modDBUtils.ScreenForNull(drAlert("Trendline"), False))
         oAlert.TrendlineDate1 = CDate(modDBUtils.ScreenForNull(drAlert("TrendlineDate1"), #1/1/1970#))

@@ -79,12 +79,12 @@ Public Class CAlertManager
                 ' Signal and pattern alerts carry no price limit, so they never count as a
                 ' duplicate of a price alert.
                 bAlertExists = CBool( _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnPatternRecognition) AndAlso _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnPatternCompletion) AndAlso _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnPatternFailure) AndAlso _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnLongSignal) AndAlso _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnShortSignal) AndAlso _
-                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.atAlertOnSignal))
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern) AndAlso _
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern) AndAlso _
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern) AndAlso _
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal) AndAlso _
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal) AndAlso _
+                    CBool(oTemp.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal))
 
                 If StrComp(oTemp.Symbol, oSymbol.Symbol, vbTextCompare) = 0 AndAlso _
                     StrComp(oTemp.Country, oSymbol.Country, vbTextCompare) = 0 AndAlso _
@@ -96,7 +96,7 @@ Public Class CAlertManager
                         ' exchange and type blocks a new one. Symbol text is compared
                         ' case-insensitively.
                         If oTemp.Limit = CSng(Format(fPrice)) AndAlso _
-                            oTemp.Status = IAlertManager.enuAlertStatus.asActive Then
+                            oTemp.Status = IAlertManager.enuAlertStatus.Alert_Active Then
 
                             Return False
                         End If
@@ -167,7 +167,7 @@ Public Class CAlertManager
                 oTemp.TrendlineDate2 = dX2 AndAlso _
                 oTemp.TrendlinePrice1 = fY1 AndAlso _
                 oTemp.TrendlinePrice2 = fY2 AndAlso _
-                oTemp.Status = IAlertManager.enuAlertStatus.asActive Then
+                oTemp.Status = IAlertManager.enuAlertStatus.Alert_Active Then
 
                 nAlertID = oTemp.AlertID
                 nRTField = oTemp.RTField
@@ -373,7 +373,7 @@ Public Class CAlertManager
                 oAlert.DateHit = CDate(ScreenForNull(rsPortfolio.Fields("DateHit").Value, #1/1/1970#))
                 oAlert.RTValueHit = CSng(ScreenForNull(rsPortfolio.Fields("RTValueHit").Value, 0.0F))
 
-                oAlert.Periodicity = CType(ScreenForNull(rsPortfolio.Fields("Periodicity").Value, enuPeriodicity.pePeriodicity_1Day), enuPeriodicity)
+                oAlert.Periodicity = CType(ScreenForNull(rsPortfolio.Fields("Periodicity").Value, enuPeriodicity.enuPeriodDaily), enuPeriodicity)
                 oAlert.Compression = CShort(ScreenForNull(rsPortfolio.Fields("Compression").Value, CShort(0)))
 
                 oAlert.Trendline = CBool(ScreenForNull(rsPortfolio.Fields("Trendline").Value, False))
@@ -440,7 +440,7 @@ Public Class CAlertManager
         oConn = Nothing
     End Sub
 
-    Public Function AddTrendlineAlertEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dCreationDate As Date, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByRef bPriceAbove As Boolean) As Integer
+    Public Function AddTrendlineAlertEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dCreationDate As Date, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByRef bPriceAbove As Boolean) As Integer Implements IAlertManager.AddTrendlineAlertEx
         Dim sError As String
 
         sError = String.Empty
@@ -452,7 +452,7 @@ Public Class CAlertManager
         End Try
     End Function
 
-    Public Sub EditTrendlineAlert(ByVal nAlertID As Integer, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByVal bAutoPriceCalc As Boolean, ByRef bPriceAbove As Boolean)
+    Public Sub EditTrendlineAlert(ByVal nAlertID As Integer, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByVal bAutoPriceCalc As Boolean, ByRef bPriceAbove As Boolean) Implements IAlertManager.EditTrendlineAlert
         Dim sError As String
 
         sError = String.Empty
@@ -487,9 +487,9 @@ Public Class CAlertManager
 
     Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
         ' Ticks drive only price-field checks, and only in realtime mode.
-        If moOTUtility.Mode <> enuMode.modeRealtime Then Return
+        If moOTUtility.Mode <> enuMode.REAL_MODE Then Return
 
-        ProcessAlerts(oRTData, True, False, 0, 0, enuSignals.signalNone, "")
+        ProcessAlerts(oRTData, True, False, 0, 0, enuSignals.enuSignalsNone, "")
     End Sub
 #End Region
 
@@ -512,18 +512,18 @@ Public Class CAlertManager
         bNewSignal = True
 
         ' Votes are processed only in realtime and backtest modes.
-        If moOTUtility.Mode <> enuMode.modeRealtime And moOTUtility.Mode <> enuMode.modeBacktest Then Return
+        If moOTUtility.Mode <> enuMode.REAL_MODE And moOTUtility.Mode <> enuMode.LAB_MODE Then Return
 
         uPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
         ' The reference trade period depends on the period kind. A period with no base uses the
         ' requested periodicity. A calculated time-based period uses its own base. All others
         ' build on their base periodicity.
-        If uPeriod.BasePeriodicity = enuPeriodicity.pePeriodicity_None Then
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, CType(1, enuPeriodicity), 1, enuNSTimeZone.nsHome, 0, CType(-100, enuPeriodicity), False, Nothing)
+        If uPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, CType(1, enuPeriodicity), 1, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
         ElseIf uPeriod.TimeBased AndAlso uPeriod.Calculated Then
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, uPeriod.BasePeriodicity, uPeriod.BaseCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.nsHome, 0, CType(-100, enuPeriodicity), False, Nothing)
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, uPeriod.BasePeriodicity, uPeriod.BaseCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
         Else
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.nsHome, 0, CType(-100, enuPeriodicity), False, Nothing)
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
         End If
 
         dSigDate = nBaseTP.MakeTradeDate(Now)
@@ -563,8 +563,8 @@ Public Class CAlertManager
 
         ' For daily and longer periods, the vote also re-checks price-field alerts. If the
         ' symbol's data is not loaded, oData is Nothing and ProcessAlerts returns at once.
-        If nPeriodicity >= enuPeriodicity.pePeriodicity_1Day Then
-            ProcessAlerts(oData, False, False, 0, 0, enuSignals.signalNone, "")
+        If nPeriodicity >= enuPeriodicity.enuPeriodDaily Then
+            ProcessAlerts(oData, False, False, 0, 0, enuSignals.enuSignalsNone, "")
         End If
 
     End Sub
@@ -669,14 +669,14 @@ Public Class CAlertManager
 
 #Region " Alert processors "
     Private Sub Compile()
-        Dim oAlert As CAlert
+        Dim oAlert As CVTAlert
 
         ' Every cached alert must be a CAlert for this loop.
         For Each oAlert In mcolAlerts.Values
             oAlert.Compile()
         Next
 
-        goIDE.UpdateDelegates(enuVBACompileProject.vbaCompileProject_AllAlerts)
+        goIDE.UpdateDelegates(enuVBACompileProject.enuCompileAlerts)
     End Sub
 
     Private Sub ProcessAlerts(ByVal oData As IOTRTData, ByVal bRealTime As Boolean, ByVal bNewSignal As Boolean, ByVal nSignalPeriodicity As enuPeriodicity, ByVal nSignalCompression As Short, ByVal nSignal As enuSignals, ByVal sNewSignalSymbol As String)
@@ -708,7 +708,7 @@ Public Class CAlertManager
                 nAlertID = CInt(colAlerts.Item(lIdx))
                 oAlert = CType(mcolAlerts.Item(nAlertID), IAlert)
 
-                If oAlert.Status = IAlertManager.enuAlertStatus.asActive Then
+                If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active Then
                     CheckAlert(oAlert, oData, bRealTime, bNewSignal, nSignalPeriodicity, nSignalCompression, nSignal, sNewSignalSymbol, False, "")
                 End If
             Next
@@ -724,7 +724,7 @@ Public Class CAlertManager
         Dim bCheckedAfterReset As Boolean
 
         If oData Is Nothing Then Return
-        If goOTProcessCallback.GetPatternPower() = enuPatternPower.powerNone Then
+        If goOTProcessCallback.GetPatternPower() = enuPatternPower.enuPatternPowerOff Then
             Return
         End If
 
@@ -745,17 +745,17 @@ Public Class CAlertManager
             ' The cast to CVTAlert means every cached alert must be that type, or the cast fails.
             oAlert = CType(mcolAlerts.Values(lIdx), CVTAlert)
 
-            If oAlert.Status = IAlertManager.enuAlertStatus.asActive AndAlso oAlert.Trendline = False Then
-                If oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternRecognition _
-                    OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternCompletion _
-                    OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternFailure Then
+            If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active AndAlso oAlert.Trendline = False Then
+                If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern _
+                    OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern _
+                    OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern Then
 
                     ' Recognition alerts must match the notified symbol, and failure alerts must
                     ' match the group field of tSymbolInfo. Completion alerts are not filtered by
                     ' symbol here.
-                    If oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternRecognition AndAlso _
+                    If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
                          StrComp(oAlert.Symbol, tSymbolInfo.sSymbol, vbTextCompare) <> 0 Then Continue For
-                    If oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternFailure AndAlso _
+                    If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
                          StrComp(oAlert.Symbol, tSymbolInfo.sGroup, vbTextCompare) <> 0 Then Continue For
 
                     tPattern = CAlertUtil.GetPattern(atPatternInfo, bCheckedAfterReset)
@@ -782,7 +782,7 @@ Public Class CAlertManager
 
                         If dTimeStampPatternChecked <> #1/2/1970# AndAlso tPattern.dDate < dTimeStampPatternChecked Then Return
 
-                        CheckAlert(oAlert, oData, False, False, nPeriod, nCompression, enuSignals.signalNone, tSymbolInfo.sSymbol, True, tPattern.sShortName)
+                        CheckAlert(oAlert, oData, False, False, nPeriod, nCompression, enuSignals.enuSignalsNone, tSymbolInfo.sSymbol, True, tPattern.sShortName)
                     End If
 
                 End If
@@ -805,15 +805,15 @@ Public Class CAlertManager
         If oAlert Is Nothing Then Return
 
         'Fetch the value of the field from the data engine
-        bValueHit = CBool(oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnLongSignal AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnShortSignal AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnSignal AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnPatternRecognition AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnPatternCompletion AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnPatternFailure AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnLongIndicator AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnShortIndicator AndAlso _
-            oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnAnyIndicator)
+        bValueHit = CBool(oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_Indicator AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_Indicator AndAlso _
+            oAlert.RTField <> IAlertManager.enuAlertType.ALERT_Indicator)
 
         If bValueHit Then
             eField = CAlertUtil.TranslateAlertToRTField(oAlert.RTField)
@@ -830,16 +830,16 @@ Public Class CAlertManager
         'Is this alert expired?
         If Not oAlert.GTC AndAlso _
             (CLng(Fix(oAlert.DateCreated.ToOADate))) < CLng(Fix(Now.ToOADate)) AndAlso _
-            oAlert.Status = IAlertManager.enuAlertStatus.asActive Then
+            oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active Then
             bExpired = True
         Else
             bExpired = False
         End If
 
         'Has a new signal hit the alert?
-        If (oAlert.RTField = IAlertManager.enuAlertType.atAlertOnLongSignal OrElse _
-            oAlert.RTField = IAlertManager.enuAlertType.atAlertOnShortSignal OrElse _
-            oAlert.RTField = IAlertManager.enuAlertType.atAlertOnSignal) AndAlso _
+        If (oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal OrElse _
+            oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal OrElse _
+            oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal) AndAlso _
             bNewSignal AndAlso _
             CheckNewSignal(oAlert, nSignal) Then
             bHit = True
@@ -848,19 +848,19 @@ Public Class CAlertManager
         End If
 
         'Check if this is an indicator alert
-        If oAlert.RTField = IAlertManager.enuAlertType.atAlertOnAnyIndicator OrElse _
-            oAlert.RTField = IAlertManager.enuAlertType.atAlertOnLongIndicator OrElse _
-            oAlert.RTField = IAlertManager.enuAlertType.atAlertOnShortIndicator Then
+        If oAlert.RTField = IAlertManager.enuAlertType.ALERT_Indicator OrElse _
+            oAlert.RTField = IAlertManager.enuAlertType.ALERT_Indicator OrElse _
+            oAlert.RTField = IAlertManager.enuAlertType.ALERT_Indicator Then
 
             ' The long side is tested first unless the alert is short-only. The short side is
             ' tested only when the long side did not hit and the alert is not long-only, so a long
             ' hit wins when both would hit.
-            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.dirShort Then
+            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.SigShort Then
                 bIndicatorHit = oAlert.IndicatorTriggered(True, oData.DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
                 sIndicatorDesc = oAlert.LongIndicator
             End If
 
-            If Not bIndicatorHit AndAlso oAlert.AlertSignalDirection <> enuSignalAlertDirections.dirLong Then
+            If Not bIndicatorHit AndAlso oAlert.AlertSignalDirection <> enuSignalAlertDirections.SigLong Then
                 bIndicatorHit = oAlert.IndicatorTriggered(False, oData.DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
                 sIndicatorDesc = oAlert.ShortIndicator
             End If
@@ -871,9 +871,9 @@ Public Class CAlertManager
                         oAlert.Periodicity = nAlertPeriodicity AndAlso _
                         oAlert.Compression = nAlertCompression) OrElse _
                      (fValue <> 0 AndAlso _
-                        oAlert.Status = IAlertManager.enuAlertStatus.asActive AndAlso _
+                        oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active AndAlso _
                         dTimeStamp >= oAlert.DateCreated AndAlso _
-                        oAlert.RTField >= IAlertManager.enuAlertType.atAlertOnOpen AndAlso _
+                        oAlert.RTField >= IAlertManager.enuAlertType.ALERT_rtOpen AndAlso _
                         ((oAlert.DirectionBelow AndAlso fValue <= oAlert.Limit) OrElse _
                          (oAlert.DirectionBelow = False AndAlso fValue >= oAlert.Limit)))
 
@@ -886,19 +886,19 @@ Public Class CAlertManager
         End If
 
         If bExpired Then
-            oAlert.Status = IAlertManager.enuAlertStatus.asExpired
+            oAlert.Status = IAlertManager.enuAlertStatus.Alert_Expired
         ElseIf bTriggered Then
             ' These types never change to asHit here. They stay active and are logged through the
             ' clone below. Long-signal alerts do become asHit and are then reset to active if
             ' AlertAlwaysActive is set.
-            If oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnShortSignal AndAlso _
-                oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnPatternCompletion AndAlso _
-                oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnSignal AndAlso _
-                oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnPatternFailure AndAlso _
-                oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnShortIndicator AndAlso _
-                oAlert.RTField <> IAlertManager.enuAlertType.atAlertOnAnyIndicator Then
+            If oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso _
+                oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+                oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso _
+                oAlert.RTField <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+                oAlert.RTField <> IAlertManager.enuAlertType.ALERT_Indicator AndAlso _
+                oAlert.RTField <> IAlertManager.enuAlertType.ALERT_Indicator Then
 
-                oAlert.Status = IAlertManager.enuAlertStatus.asHit
+                oAlert.Status = IAlertManager.enuAlertStatus.Alert_Triggered
                 oAlert.DateHit = Now
             End If
 
@@ -907,7 +907,7 @@ Public Class CAlertManager
             ' AlertType is a bit set. Bit 0 (value 1) plays the sound, bit 1 (value 2) shows the
             ' popup and bit 2 (value 4) brings up the viewer. For example, 5 means sound plus
             ' viewer. Integer division binds tighter than Mod, so AlertType \ 4 Mod 2 reads bit 2.
-            If oAlert.AlertType \ 4 Mod 2 = 1 And Not moOTUtility.Mode = enuMode.modeInitializing Then
+            If oAlert.AlertType \ 4 Mod 2 = 1 And Not moOTUtility.Mode = enuMode.STARTUP_MODE Then
                 moAlertsViewer.Show()
                 moAlertsViewer.WindowState = FormWindowState.Normal
             End If
@@ -916,7 +916,7 @@ Public Class CAlertManager
                 PlayAlertSound(oAlert.WAVPath)
             End If
 
-            If oAlert.AlertType \ 2 Mod 2 = 1 And Not moOTUtility.Mode = enuMode.modeInitializing Then
+            If oAlert.AlertType \ 2 Mod 2 = 1 And Not moOTUtility.Mode = enuMode.STARTUP_MODE Then
                 ShowAlert(oAlert, bNewSignal, nAlertPeriodicity, nAlertCompression, nSignal, fValue, sAlertSymbol, bNewPattern, sPatternName, bIndicatorHit, sIndicatorDesc)
             End If
 
@@ -927,13 +927,13 @@ Public Class CAlertManager
             End If
 
             If _
-               oAlert.RTField = IAlertManager.enuAlertType.atAlertOnShortSignal _
-               OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternCompletion _
-               OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnShortIndicator _
-               OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnSignal _
-               OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnPatternFailure _
-               OrElse oAlert.RTField = IAlertManager.enuAlertType.atAlertOnAnyIndicator _
-               OrElse (oAlert.RTField = IAlertManager.enuAlertType.atAlertOnLongSignal AndAlso oAlert.AlertAlwaysActive) Then
+               oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal _
+               OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern _
+               OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_Indicator _
+               OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal _
+               OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPattern _
+               OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_Indicator _
+               OrElse (oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignal AndAlso oAlert.AlertAlwaysActive) Then
 
                 ' Repeating alert types are recorded as a hit copy while the original goes back to
                 ' active, so they keep firing. The copy takes the symbol that actually fired,
@@ -942,10 +942,10 @@ Public Class CAlertManager
                 oClone = CType(oAlert.Clone(), IAlert)
 
                 oClone.Symbol = sAlertSymbol
-                oClone.Status = IAlertManager.enuAlertStatus.asHit
+                oClone.Status = IAlertManager.enuAlertStatus.Alert_Triggered
                 oClone.DateHit = Now
 
-                oAlert.Status = IAlertManager.enuAlertStatus.asActive
+                oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active
 
                 If moAlertData.AddAlert(oClone) Then
                     AddAlertToCache(oClone)
@@ -965,13 +965,13 @@ Public Class CAlertManager
     Private Function CheckNewSignal(ByVal oAlert As IAlert, ByVal nSignal As enuSignals) As Boolean
         ' The alert's direction chooses which sides count. A direction outside the three handled
         ' returns False.
-        If oAlert.AlertSignalDirection = enuSignalAlertDirections.dirBoth Then
+        If oAlert.AlertSignalDirection = enuSignalAlertDirections.Both Then
             Return CheckNewSignal(oAlert, nSignal, True, True)
         Else
-            If oAlert.AlertSignalDirection = enuSignalAlertDirections.dirLong Then
+            If oAlert.AlertSignalDirection = enuSignalAlertDirections.SigLong Then
                 Return CheckNewSignal(oAlert, nSignal, True, False)
             Else
-                If oAlert.AlertSignalDirection = enuSignalAlertDirections.dirShort Then
+                If oAlert.AlertSignalDirection = enuSignalAlertDirections.SigShort Then
                     Return CheckNewSignal(oAlert, nSignal, False, True)
                 End If
             End If
@@ -984,40 +984,40 @@ Public Class CAlertManager
     ''' </summary>
     Private Function CheckNewSignal(ByVal oAlert As IAlert, ByVal nSignal As enuSignals, ByVal bLong As Boolean, ByVal bShort As Boolean) As Boolean
         If ((oAlert.AlertSignalType) And enuSignalAlertType.satPendingSignal) = enuSignalAlertType.satPendingSignal Then
-            If nSignal = enuSignals.signalPendingLong Then
+            If nSignal = enuSignals.enuSignalsPendingLong Then
                 If bLong Then Return True
             End If
-            If nSignal = enuSignals.signalPendingShort Then
+            If nSignal = enuSignals.enuSignalsPendingShort Then
                 If bShort Then Return True
             End If
         End If
 
         If ((oAlert.AlertSignalType) And enuSignalAlertType.satRegularSignal) = enuSignalAlertType.satRegularSignal Then
-            If nSignal = enuSignals.signalLong Then
+            If nSignal = enuSignals.enuSignalsLong Then
                 If bLong Then Return True
             End If
-            If nSignal = enuSignals.signalShort Then
+            If nSignal = enuSignals.enuSignalsShort Then
                 If bShort Then Return True
             End If
         End If
 
         If ((oAlert.AlertSignalType) And enuSignalAlertType.satReinforcedSignal) = enuSignalAlertType.satReinforcedSignal Then
-            If nSignal = enuSignals.signalReinforcedLong Then
+            If nSignal = enuSignals.enuSignalsReinforcingLong Then
                 If bLong Then Return True
             End If
-            If nSignal = enuSignals.signalReinforcedShort Then
+            If nSignal = enuSignals.enuSignalsReinforcingShort Then
                 If bShort Then Return True
             End If
         End If
 
         If ((oAlert.AlertSignalType) And enuSignalAlertType.satPendingExit) = enuSignalAlertType.satPendingExit Then
-            If nSignal = enuSignals.signalPendingExit Then
+            If nSignal = enuSignals.enuSignalsPendingExit Then
                 Return True
             End If
         End If
 
         If ((oAlert.AlertSignalType) And enuSignalAlertType.satRegularExit) = enuSignalAlertType.satRegularExit Then
-            If nSignal = enuSignals.signalExit Then
+            If nSignal = enuSignals.enuSignalsExit Then
                 Return True
             End If
         End If
@@ -1050,21 +1050,21 @@ Public Class CAlertManager
             ' before the named cases are tested.
             If bLong = CBool((nSignal And 496) <> 0) Then
                 sSignal = "Exit"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalExit) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsExit) Then
                 sSignal = "Exit"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalLong) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsLong) Then
                 sSignal = "Long"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalShort) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsShort) Then
                 sSignal = "Short"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalPendingLong) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsPendingLong) Then
                 sSignal = "Pending Long"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalPendingShort) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsPendingShort) Then
                 sSignal = "Pending Short"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalPendingExit) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsPendingExit) Then
                 sSignal = "Pending Exit"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalReinforcedLong) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsReinforcingLong) Then
                 sSignal = "Reinforced Long"
-            ElseIf bLong = CBool(nSignal = enuSignals.signalReinforcedShort) Then
+            ElseIf bLong = CBool(nSignal = enuSignals.enuSignalsReinforcingShort) Then
                 sSignal = "Reinforced Short"
             Else
                 sSignal = "Unknown"
@@ -1165,7 +1165,7 @@ Public Class CAlertManager
         moAlertsViewer.AddAlert(oAlert)
 
         ' Only active alerts subscribe the manager to ticks for their symbol.
-        If oAlert.Status = IAlertManager.enuAlertStatus.asActive Then
+        If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active Then
             moDataManager.Notify(oAlert.Symbol, oAlert.Country, oAlert.Exchange, oAlert.SymbolType, Me)
         End If
     End Sub

@@ -2,7 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports ZenveLor
-Imports ZenveLor.IAlertManager
+Imports enuAlertType = ZenveLor.IAlertManager.enuAlertType
+Imports enuAlertStatus = ZenveLor.IAlertManager.enuAlertStatus
 Imports VelnoMex
 
 Friend Class CAlertUtil
@@ -14,43 +15,43 @@ Friend Class CAlertUtil
     Friend Shared Function AlertTypeName(ByVal nAlertType As enuAlertType) As String
         Dim sResult As String
         Select Case nAlertType
-            Case enuAlertType.AnyNewSignal
+            Case enuAlertType.ALERT_NewSignalAnySymbol
                 sResult = "New Signal"
-            Case enuAlertType.AnyNewPattern
+            Case enuAlertType.ALERT_NewPatternAnySymbol
                 sResult = "New Pattern"
-            Case enuAlertType.FiftyTwoWeekHigh
+            Case enuAlertType.ALERT_rt52WeekHigh
                 sResult = "52 Week High"
-            Case enuAlertType.FiftyTwoWeekLow
+            Case enuAlertType.ALERT_rt52WeekLow
                 sResult = "52 Week Low"
-            Case enuAlertType.Ask
-                sResult = enuField.Ask.ToString
-            Case enuAlertType.AskSize
+            Case enuAlertType.ALERT_rtAsk
+                sResult = enuField.enuFieldAsk.ToString
+            Case enuAlertType.ALERT_rtAskSize
                 sResult = "Ask Size"
-            Case enuAlertType.Bid
-                sResult = enuField.Bid.ToString
-            Case enuAlertType.BidSize
+            Case enuAlertType.ALERT_rtBid
+                sResult = enuField.enuFieldBid.ToString
+            Case enuAlertType.ALERT_rtBidSize
                 sResult = "Bid Size"
-            Case enuAlertType.High
-                sResult = enuField.High.ToString
-            Case enuAlertType.Last
-                sResult = enuField.Last.ToString
-            Case enuAlertType.Low
-                sResult = enuField.Low.ToString
-            Case enuAlertType.NetChange
+            Case enuAlertType.ALERT_rtHigh
+                sResult = enuField.enuFieldHigh.ToString
+            Case enuAlertType.ALERT_rtLast
+                sResult = enuField.enuFieldLast.ToString
+            Case enuAlertType.ALERT_rtLow
+                sResult = enuField.enuFieldLow.ToString
+            Case enuAlertType.ALERT_rtNet
                 sResult = "Net Change"
-            Case enuAlertType.NetPercentChange
+            Case enuAlertType.ALERT_rtNetPct
                 sResult = "Net Percent Change"
-            Case enuAlertType.Open
-                sResult = enuField.Open.ToString
-            Case enuAlertType.OpenInterest
+            Case enuAlertType.ALERT_rtOpen
+                sResult = enuField.enuFieldOpen.ToString
+            Case enuAlertType.ALERT_rtOpenInt
                 sResult = "Open Interest"
-            Case enuAlertType.PreviousClose
+            Case enuAlertType.ALERT_rtPrevClose
                 sResult = "Previous Close"
-            Case enuAlertType.TradeSize
+            Case enuAlertType.ALERT_rtTradeSize
                 sResult = "Trade Size"
-            Case enuAlertType.Volume
-                sResult = enuField.Volume.ToString
-            Case enuAlertType.Signal
+            Case enuAlertType.ALERT_rtVolume
+                sResult = enuField.enuFieldVolume.ToString
+            Case enuAlertType.ALERT_NewSignal
                 sResult = "New Signal"
             Case Else
                 sResult = "?"
@@ -65,53 +66,53 @@ Friend Class CAlertUtil
     Friend Shared Function TranslateAlertToRTField(ByVal nAlert As enuAlertType) As enuField
         Select Case nAlert
 
-            Case enuAlertType.FiftyTwoWeekHigh
-                TranslateAlertToRTField = enuField.FiftyTwoWeekHigh
+            Case enuAlertType.ALERT_rt52WeekHigh
+                TranslateAlertToRTField = enuField.enuField52WeekHigh
 
-            Case enuAlertType.FiftyTwoWeekLow
-                TranslateAlertToRTField = enuField.FiftyTwoWeekLow
+            Case enuAlertType.ALERT_rt52WeekLow
+                TranslateAlertToRTField = enuField.enuField52WeekLow
 
-            Case enuAlertType.Ask
-                TranslateAlertToRTField = enuField.Ask
+            Case enuAlertType.ALERT_rtAsk
+                TranslateAlertToRTField = enuField.enuFieldAsk
 
-            Case enuAlertType.AskSize
-                TranslateAlertToRTField = enuField.AskSize
+            Case enuAlertType.ALERT_rtAskSize
+                TranslateAlertToRTField = enuField.enuFieldAskSize
 
-            Case enuAlertType.Bid
-                TranslateAlertToRTField = enuField.Bid
+            Case enuAlertType.ALERT_rtBid
+                TranslateAlertToRTField = enuField.enuFieldBid
 
-            Case enuAlertType.BidSize
-                TranslateAlertToRTField = enuField.BidSize
+            Case enuAlertType.ALERT_rtBidSize
+                TranslateAlertToRTField = enuField.enuFieldBidSize
 
-            Case enuAlertType.High
-                TranslateAlertToRTField = enuField.High
+            Case enuAlertType.ALERT_rtHigh
+                TranslateAlertToRTField = enuField.enuFieldHigh
 
-            Case enuAlertType.Last
-                TranslateAlertToRTField = enuField.Last
+            Case enuAlertType.ALERT_rtLast
+                TranslateAlertToRTField = enuField.enuFieldLast
 
-            Case enuAlertType.Low
-                TranslateAlertToRTField = enuField.Low
+            Case enuAlertType.ALERT_rtLow
+                TranslateAlertToRTField = enuField.enuFieldLow
 
-            Case enuAlertType.NetChange
-                TranslateAlertToRTField = enuField.NetChange
+            Case enuAlertType.ALERT_rtNet
+                TranslateAlertToRTField = enuField.enuFieldNet
 
-            Case enuAlertType.NetPercentChange
-                TranslateAlertToRTField = enuField.NetPercentChange
+            Case enuAlertType.ALERT_rtNetPct
+                TranslateAlertToRTField = enuField.enuFieldNetPct
 
-            Case enuAlertType.Open
-                TranslateAlertToRTField = enuField.Open
+            Case enuAlertType.ALERT_rtOpen
+                TranslateAlertToRTField = enuField.enuFieldOpen
 
-            Case enuAlertType.OpenInterest
-                TranslateAlertToRTField = enuField.OpenInterest
+            Case enuAlertType.ALERT_rtOpenInt
+                TranslateAlertToRTField = enuField.enuFieldOpenInt
 
-            Case enuAlertType.PreviousClose
-                TranslateAlertToRTField = enuField.PreviousClose
+            Case enuAlertType.ALERT_rtPrevClose
+                TranslateAlertToRTField = enuField.enuFieldPrevClose
 
-            Case enuAlertType.TradeSize
-                TranslateAlertToRTField = enuField.TradeSize
+            Case enuAlertType.ALERT_rtTradeSize
+                TranslateAlertToRTField = enuField.enuFieldTradeSize
 
-            Case enuAlertType.Volume
-                TranslateAlertToRTField = enuField.Volume
+            Case enuAlertType.ALERT_rtVolume
+                TranslateAlertToRTField = enuField.enuFieldVolume
 
         End Select
     End Function
@@ -152,7 +153,7 @@ Friend Class CAlertUtil
 
     Friend Shared ReadOnly Property DefaultSymbolType() As enuSymbolType
         Get
-            Return enuSymbolType.Stock
+            Return enuSymbolType.enuSymbolTypeStock
         End Get
     End Property
 
@@ -209,8 +210,8 @@ Friend Class CAlertUtil
             oAlert = colAlerts.Values(i)
             With oAlert
                 If StrComp(.Symbol, sSymbol, vbTextCompare) = 0 Then
-                    If .Status = enuAlertStatus.Active Then
-                        If .RTField = enuAlertType.AnyNewPattern Then
+                    If .Status = enuAlertStatus.Alert_Active Then
+                        If .RTField = enuAlertType.ALERT_NewPatternAnySymbol Then
                             If .Periodicity = nPeriod Then
                                 If .Compression = nCompression Then
                                     Return .DateHit
@@ -234,8 +235,8 @@ Friend Class CAlertUtil
             oAlert = colAlerts(i)
             With oAlert
                 If StrComp(.Symbol, sSymbol, vbTextCompare) = 0 Then
-                    If .Status = enuAlertStatus.Active Then
-                        If .RTField = enuAlertType.AnyNewPattern Then
+                    If .Status = enuAlertStatus.Alert_Active Then
+                        If .RTField = enuAlertType.ALERT_NewPatternAnySymbol Then
                             If .Periodicity = nPeriod Then
                                 If .Compression = nCompression Then
                                     Return .DateHit

@@ -25,7 +25,7 @@ Partial Public Class CBrokerManager
 			 IOTVBAScriptNotify
 
 #Region "Member Variables"
-	Private mcolBrokers As CBrokerClientCollection
+	Private mcolBrokers As IBrokerClientCollection
 	''' <summary>
 	''' The client used in the normal mode. It is Nothing from a disconnect in
 	''' SetDefaultBrokerInternal until the next successful connect.
@@ -44,8 +44,8 @@ Partial Public Class CBrokerManager
 	Private moOTUtility As COTUtility
 	Private moDefaultTradePlanMgr As CTradePlanManager
 	Private moAlertManager As CVTAlertManager
-	Private moGameControl As CGameControl
-	Private moLabControl As CLabControl
+	Private moGameControl As IGameControl
+	Private moLabControl As ILabControl
 	Private moEliteTraderManager As CEliteTraderManager
 	Private moReporting As CReporting
 	Private moNotifyManager As CNotificationManager
@@ -106,12 +106,12 @@ Partial Public Class CBrokerManager
 			moSWLiveTradeServer = Nothing
 		End If
 
-		If moAlertManager IsNot Nothing Then moAlertManager.Dispose()
+		If moAlertManager IsNot Nothing Then CType(moAlertManager, IDisposable).Dispose()
 		If moGameControl IsNot Nothing Then moGameControl.Dispose()
 		If moLabControl IsNot Nothing Then moLabControl.Dispose()
 		If moNotifyManager IsNot Nothing Then moNotifyManager.Dispose()
-		If moDataManager IsNot Nothing Then moDataManager.Dispose()
-		If moAnalyzeManager IsNot Nothing Then moAnalyzeManager.Dispose()
+		If moDataManager IsNot Nothing Then CType(moDataManager, IDisposable).Dispose()
+		If moAnalyzeManager IsNot Nothing Then CType(moAnalyzeManager, IDisposable).Dispose()
 		If moOTUtility IsNot Nothing Then moOTUtility.Dispose()
 
 		' The VBA folder is cleared before disposal, as it is at startup.
@@ -168,6 +168,12 @@ Partial Public Class CBrokerManager
 
 		goProcess.ProcessMajor = "Initializing Brokerage Engine"
 
+		' The licence checks below (which live brokers exist) need the licence object.
+		If goSecurity Is Nothing Then
+			goSecurity = New VTIndi110.CSecurity
+			goSecurity.Initialize()
+		End If
+
 		'Open the database
 		moBrokerageDB = goDBEngine.OpenDatabase(VelnoMex.CDBUtils.BrokerageDBPath())
 
@@ -197,7 +203,7 @@ Partial Public Class CBrokerManager
 		CLogUtils.Initialize(oIni)
 		CLogUtils.ArchiveLog()
 		CLogUtils.LogIt("********BrokerageEngine initialization (OT startup)..********", _
-		 CLogUtils.enuLogFrequency.Always)
+		 CLogUtils.enuLogFrequency.enuNormal)
 
 		moNotifyManager = New CNotificationManager
 		moAnalyzeManager = New CAnalyzeManager(moOTUtility)
@@ -212,26 +218,36 @@ Partial Public Class CBrokerManager
 		' The keys added here are looked up by literal name elsewhere ("Paper", "Simulation",
 		' "SimulationMode", "Paper-GameMode"). Renaming one means changing every lookup.
 		mcolBrokers.AddClient("Paper", New CPaperClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, _
-		 moNotifyManager, moBrokerageDB, moThreadSynch, "", enuMode.RealTime, False))
+		 moNotifyManager, moBrokerageDB, moThreadSynch, "", enuMode.REAL_MODE, False))
 		mcolBrokers.AddClient("Simulation", New CPaperClient(moDataManager, moAnalyzeManager, moOTUtility, Nothing, _
-		 moNotifyManager, moBrokerageDB, moThreadSynch, "Simulation", enuMode.RealTime, True))
+		 moNotifyManager, moBrokerageDB, moThreadSynch, "Simulation", enuMode.REAL_MODE, True))
 		mcolBrokers.AddClient("SimulationMode", New CPaperClient(moDataManager, moAnalyzeManager, moOTUtility, Nothing, _
-		 moNotifyManager, moBrokerageDB, moThreadSynch, "SimulationMode", enuMode.LabMode, False))
+		 moNotifyManager, moBrokerageDB, moThreadSynch, "SimulationMode", enuMode.LAB_MODE, False))
 		mcolBrokers.AddClient("Paper-GameMode", New CPaperClient(moDataManager, moAnalyzeManager, moOTUtility, Nothing, _
-		 moNotifyManager, moBrokerageDB, moThreadSynch, "Paper-GameMode", enuMode.GameMode, False))
+		 moNotifyManager, moBrokerageDB, moThreadSynch, "Paper-GameMode", enuMode.GAME_MODE, False))
 		' With this licence flag set, only that single live client is added. Otherwise the
 		' brokerage flags decide which other live clients are present.
 		If goSecurity.AuthorizedDalveDex Then
+#If VTDALVEDEX110 Then
 			mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 		Else
 			If goSecurity.AuthorizedGXTrader OrElse goSecurity.AuthorizedBrokerage Then
+#If ELROVAN Then
 				mcolBrokers.AddClient("GXTrader", New CTranscendClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 			End If
 
 			If goSecurity.AuthorizedBrokerage Then
+#If VTMBTRADING110 Then
 				mcolBrokers.AddClient("MB Trading", New CMBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
+#If VTINTERACTIVEBROKERS110 Then
 				mcolBrokers.AddClient("Interactive Brokers", New CIBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
+#If VTDALVEDEX110 Then
 				mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 			End If
 		End If
 
@@ -477,7 +493,7 @@ Partial Public Class CBrokerManager
 					'Send historical orders
 					For Each oo As IOrder In GetOrdersSortedByDate(moDefaultClient.HistOrderCollection.Orders)
 						If String.Compare(oo.AccountName, sAccount, True) = 0 AndAlso
-							oo.OrderEvent = IOrder.enuOrderEvent.Executed Then
+							oo.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted Then
 
 							' An order is included when either its order date or its execution
 							' date falls on or after the start. An order placed earlier but filled
@@ -616,7 +632,7 @@ Partial Public Class CBrokerManager
 
 			For Each oOrder As IOrder In moDefaultClient.HistOrderCollection.Orders
 				If String.Compare(oOrder.AccountName, sAccount, True) = 0 AndAlso
-					oOrder.OrderEvent = IOrder.enuOrderEvent.Executed Then
+					oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted Then
 
 					If oOrder.OrderDate >= dPastDate OrElse oOrder.ExecutionDate >= dPastDate Then
 						colOrders.Add(moEliteTraderManager.CreateOmniVestOrderFromOTOrder(oOrder, sBroker, sortAccounts.Item(sAccount), dEquity))
@@ -690,7 +706,7 @@ Partial Public Class CBrokerManager
 
 		'Look for the oldest executed order
 		For Each oHistOrder In moDefaultClient.HistOrderCollection.Orders
-			If oHistOrder.OrderEvent = IOrder.enuOrderEvent.Executed AndAlso
+			If oHistOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted AndAlso
 			 String.Compare(oHistOrder.AccountName, sAccount, True) = 0 Then
 
 				If oHistOrder.OrderDate < dStart Then
@@ -731,22 +747,30 @@ Partial Public Class CBrokerManager
 					'then DalveDex is set in the container rather than WELRITEC.
 
 					If mcolBrokers.ContainsClient("DalveDex") = False Then
+#If VTDALVEDEX110 Then
 						mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 						bChanged = True
 					End If
 
 				Else
 					'Not authorized for DalveDex, restore brokerage back
 					If mcolBrokers.ContainsClient("MB Trading") = False Then
+#If VTMBTRADING110 Then
 						mcolBrokers.AddClient("MB Trading", New CMBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 						bChanged = True
 					End If
 					If mcolBrokers.ContainsClient("Interactive Brokers") = False Then
+#If VTINTERACTIVEBROKERS110 Then
 						mcolBrokers.AddClient("Interactive Brokers", New CIBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 						bChanged = True
 					End If
 					If mcolBrokers.ContainsClient("DalveDex") = False Then
+#If VTDALVEDEX110 Then
 						mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 						bChanged = True
 					End If
 				End If
@@ -758,7 +782,9 @@ Partial Public Class CBrokerManager
 			If goSecurity.AuthorizedBrokerage AndAlso Not goSecurity.AuthorizedDalveDex Then
 				' can only add WELRITEC if we don't have TK as a customer... TK client is already there as the alternative back-up
 				If mcolBrokers.ContainsClient("GXTrader") = False Then
+#If ELROVAN Then
 					mcolBrokers.AddClient("GXTrader", New CTranscendClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
+#End If
 					bChanged = True
 				End If
 			End If
@@ -804,7 +830,7 @@ Partial Public Class CBrokerManager
 		End With
 
 		'Import the Alerts into the new Alert manager Client
-		moAlertManager.ImportAlerts(sPortfolioDBPath, sOTDBPath)
+		CType(moAlertManager, IAlertManager).ImportAlerts(sPortfolioDBPath, sOTDBPath)
 
 		'Archive the portfolio file by deleting it, so we don't import it again
 		oBroker.Disconnect()
@@ -880,10 +906,10 @@ Partial Public Class CBrokerManager
 				oAnalyze = moDefaultClient
 
 				'Recalc the current 
-				oAnalyze.NotifyVote(oSymbolInfo.sName, oSymbolInfo.sCountry, oSymbolInfo.sExchange, oSymbolInfo.nSymbolType, ePeriodicity, nEndMinute, "", "", 0, 0, 0, 0, 0, 0, enuSignals.NoSignal, enuSignals.NoSignal)
+				oAnalyze.NotifyVote(oSymbolInfo.sName, oSymbolInfo.sCountry, oSymbolInfo.sExchange, oSymbolInfo.nSymbolType, ePeriodicity, nEndMinute, "", "", 0, 0, 0, 0, 0, 0, enuSignals.enuSignalsNone, enuSignals.enuSignalsNone)
 
 				oAnalyze = moDefaultClient.TradePlanManager
-				oAnalyze.NotifyVote(oSymbolInfo.sName, oSymbolInfo.sCountry, oSymbolInfo.sExchange, oSymbolInfo.nSymbolType, ePeriodicity, nEndMinute, "", "", 0, 0, 0, 0, 0, 0, enuSignals.NoSignal, enuSignals.NoSignal)
+				oAnalyze.NotifyVote(oSymbolInfo.sName, oSymbolInfo.sCountry, oSymbolInfo.sExchange, oSymbolInfo.nSymbolType, ePeriodicity, nEndMinute, "", "", 0, 0, 0, 0, 0, 0, enuSignals.enuSignalsNone, enuSignals.enuSignalsNone)
 
 				'What this does is also force a recalc of the pure valuation 
 				moOTUtility.RefreshChart(oSymbolInfo.sName, oSymbolInfo.sCountry, oSymbolInfo.sExchange, oSymbolInfo.nSymbolType)
@@ -1019,7 +1045,7 @@ Partial Public Class CBrokerManager
 				End If
 			Else
 				If StrComp(sName, moDefaultClient.Name, CompareMethod.Text) = 0 Then
-					bConnected = (moDefaultClient.PaperBased OrElse TypeOf moDefaultClient Is ElroVan.CTranscendClient)
+					bConnected = (moDefaultClient.PaperBased OrElse IsTranscendClient(moDefaultClient))
 					If (Not bConnected AndAlso _
 						(StrComp(moDefaultClient.UserID, sUserID, CompareMethod.Text) = 0 And _
 						StrComp(moDefaultClient.Password, sPassword, CompareMethod.Text) = 0 And _
@@ -1079,7 +1105,7 @@ Partial Public Class CBrokerManager
 
 		'If this object is in DalrizaInternal = true and simulation mode 
 		'Allow the transfer to Elite 
-		If goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LabMode Then
+		If goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LAB_MODE Then
 			Dim sIniFile As String
 
 			sIniFile = UserAppPath & "\Debug.INI"
@@ -1146,9 +1172,9 @@ Partial Public Class CBrokerManager
 		'*******************************************************************************
 
 		Select Case moOTUtility.Mode
-			Case ZenveLor.enuMode.GameMode
+			Case ZenveLor.enuMode.GAME_MODE
 				moGameControl.ShowAccountInfo()
-			Case ZenveLor.enuMode.LabMode
+			Case ZenveLor.enuMode.LAB_MODE
 				moLabControl.ShowAccountInfo()
 			Case Else
 				If moDefaultClient IsNot Nothing AndAlso moDefaultClient.Connected Then
@@ -1164,9 +1190,9 @@ Partial Public Class CBrokerManager
 		'Returns:     none
 		'*******************************************************************************
 		Select Case moOTUtility.Mode
-			Case ZenveLor.enuMode.GameMode
+			Case ZenveLor.enuMode.GAME_MODE
 				moGameControl.ShowPositionInfo()
-			Case ZenveLor.enuMode.LabMode
+			Case ZenveLor.enuMode.LAB_MODE
 				moLabControl.ShowPositionInfo()
 			Case Else
 				If moDefaultClient IsNot Nothing AndAlso moDefaultClient.Connected Then
@@ -1182,9 +1208,9 @@ Partial Public Class CBrokerManager
 		'Returns:     none
 		'*******************************************************************************
 		Select Case moOTUtility.Mode
-			Case ZenveLor.enuMode.GameMode
+			Case ZenveLor.enuMode.GAME_MODE
 				moGameControl.ShowOrderInfo()
-			Case ZenveLor.enuMode.LabMode
+			Case ZenveLor.enuMode.LAB_MODE
 				moLabControl.ShowOrderInfo()
 			Case Else
 				If moDefaultClient IsNot Nothing AndAlso moDefaultClient.Connected Then
@@ -1201,9 +1227,9 @@ Partial Public Class CBrokerManager
 		'*******************************************************************************
 
 		Select Case moOTUtility.Mode
-			Case ZenveLor.enuMode.GameMode
+			Case ZenveLor.enuMode.GAME_MODE
 				moGameControl.ShowNotifications()
-			Case ZenveLor.enuMode.LabMode
+			Case ZenveLor.enuMode.LAB_MODE
 				moLabControl.ShowNotifications()
 			Case Else
 				If moDefaultClient IsNot Nothing AndAlso moDefaultClient.Connected Then
@@ -1293,22 +1319,22 @@ Partial Public Class CBrokerManager
 		moReporting = New CReporting(moDefaultClient)
 
 		Select Case nReportType
-			Case enuReportTypes.AccountInfo
+			Case enuReportTypes.enuPortfolioAccountSummary
 				bRes = moReporting.GenerateAccountReport(bPrint)
 
-			Case enuReportTypes.OpenPositionInfo
+			Case enuReportTypes.enuPortfolioOpenPositions
 				bRes = moReporting.GenerateOpenPositionsReport(sAccountName, bPrint)
 
-			Case enuReportTypes.ClosedPositionInfo
+			Case enuReportTypes.enuPortfolioClosedPositions
 				bRes = moReporting.GenerateClosedPositionsReport(sAccountName, dBeginDate, dEndDate, bPrint)
 
-			Case enuReportTypes.OpenOrderInfo
+			Case enuReportTypes.enuPortfolioOrdersPending
 				bRes = moReporting.GenerateOpenOrdersReport(sAccountName, bPrint)
 
-			Case enuReportTypes.ScheduleDInfo
+			Case enuReportTypes.enuPortfolioScheduleD
 				bRes = moReporting.GenerateScheduleDReport(sAccountName, dBeginDate, dEndDate, bShortTerm, bPrint)
 
-			Case enuReportTypes.TransactionReport
+			Case enuReportTypes.enuPortfolioTransactionHistory
 				bRes = moReporting.GenerateTransactionReport(sAccountName, dBeginDate, dEndDate, bPrint)
 		End Select
 
@@ -1818,9 +1844,9 @@ Partial Public Class CBrokerManager
 			If moOTUtility Is Nothing Then Return Nothing
 
 			Select Case moOTUtility.Mode
-				Case enuMode.GameMode
+				Case enuMode.GAME_MODE
 					Return moGameControl.Client
-				Case enuMode.LabMode
+				Case enuMode.LAB_MODE
 					Return moLabControl.Client
 				Case Else
 					Return moDefaultClient
@@ -1898,7 +1924,7 @@ Partial Public Class CBrokerManager
 		'Fix for #2080: changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
 		If sBroker IsNot Nothing AndAlso InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			goProcess.ProcessMajor = TL("Connection made to '%1'.", sBroker)
-			CLogUtils.LogIt(String.Format("{0}: Connection established.", sBroker), CLogUtils.enuLogFrequency.Always)
+			CLogUtils.LogIt(String.Format("{0}: Connection established.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 		End If
 
 		moOTUtility.OnConnect(sBroker)
@@ -1915,7 +1941,7 @@ Partial Public Class CBrokerManager
 		'Fix for #2080: changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
 		If sBroker IsNot Nothing AndAlso InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			goProcess.ProcessMajor = TL("Disconnected from '%1'.", sBroker)
-			CLogUtils.LogIt(String.Format("{0}: Disconnected.", sBroker), CLogUtils.enuLogFrequency.Always)
+			CLogUtils.LogIt(String.Format("{0}: Disconnected.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 		End If
 
 		moOTUtility.OnDisconnect(sBroker, bAutoReconnect)
@@ -1941,10 +1967,10 @@ Partial Public Class CBrokerManager
 		If InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			If bSucceeded Then
 				goProcess.ProcessMajor = TL("Successful login made to '%1'.", sBroker)
-				CLogUtils.LogIt(String.Format("{0}: Successful login.", sBroker), CLogUtils.enuLogFrequency.Always)
+				CLogUtils.LogIt(String.Format("{0}: Successful login.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 			Else
 				goProcess.ProcessMajor = TL("Unsuccessful login made to '%1'.", sBroker)
-				CLogUtils.LogIt(String.Format("{0}: Unsuccessful login.", sBroker), CLogUtils.enuLogFrequency.Always)
+				CLogUtils.LogIt(String.Format("{0}: Unsuccessful login.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 			End If
 		End If
 
@@ -1960,10 +1986,10 @@ Partial Public Class CBrokerManager
 		'*******************************************************************************
 		If bSucceeded Then
 			goProcess.ProcessMajor = TL("Successful login made to the '%1' Quotes Server.", sBroker)
-			CLogUtils.LogIt(String.Format("{0}: Successful login to quotes server.", sBroker), CLogUtils.enuLogFrequency.Always)
+			CLogUtils.LogIt(String.Format("{0}: Successful login to quotes server.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 		Else
 			goProcess.ProcessMajor = TL("Unsuccessful login made to the '%1' Quotes Server.", sBroker)
-			CLogUtils.LogIt(String.Format("{0}: Unsuccessful login to quotes server.", sBroker), CLogUtils.enuLogFrequency.Always)
+			CLogUtils.LogIt(String.Format("{0}: Unsuccessful login to quotes server.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 		End If
 		moOTUtility.QuotesOnLogon(sBroker, bSucceeded)
 	End Sub
@@ -1975,7 +2001,7 @@ Partial Public Class CBrokerManager
 		'Returns: Nothing
 		'*******************************************************************************
 		goProcess.ProcessMajor = TL("Connection made to the '%1' Quote Server.", sBroker)
-		CLogUtils.LogIt(String.Format("{0}: Connection made to quotes server.", sBroker), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("{0}: Connection made to quotes server.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 
 		moOTUtility.QuotesOnConnect(sBroker)
 	End Sub
@@ -1987,7 +2013,7 @@ Partial Public Class CBrokerManager
 		'Returns: Nothing
 		'*******************************************************************************
 		goProcess.ProcessMajor = TL("Disconnected from the '%1' Quote Server.", sBroker)
-		CLogUtils.LogIt(String.Format("{0}: Disconnection to quotes server.", sBroker), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("{0}: Disconnection to quotes server.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
 		moOTUtility.QuotesOnDisconnect(sBroker)
 	End Sub
 #End Region
@@ -2001,7 +2027,7 @@ Partial Public Class CBrokerManager
 		'Returns:     Nothing
 		'*******************************************************************************
 
-		CLogUtils.LogIt(String.Format("Account has been added (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Account has been added (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 	End Sub
 
 	Private Sub AccountChanged(ByVal oAccount As IAccount) Implements IAccountEventsNotify.AccountChanged
@@ -2011,7 +2037,7 @@ Partial Public Class CBrokerManager
 		'Returns:     Nothing
 		'*******************************************************************************
 
-		CLogUtils.LogIt(String.Format("Account has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Account has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 	End Sub
 
 	Private Sub EquityCurveUpdated(ByVal oAccount As IAccount) Implements IAccountEventsNotify.EquityCurveUpdated
@@ -2021,7 +2047,7 @@ Partial Public Class CBrokerManager
 		'Returns: Nothing
 		'*******************************************************************************
 
-		CLogUtils.LogIt(String.Format("Account equity curve has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Account equity curve has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 	End Sub
 
 	Private Sub AccountDefaultChanged(ByVal oAccount As IAccount) Implements IAccountEventsNotify.AccountDefaultChanged
@@ -2032,7 +2058,7 @@ Partial Public Class CBrokerManager
 		'*******************************************************************************
 		Dim oTradePlanMgr As ITradePlanManager
 
-		CLogUtils.LogIt(String.Format("Default account has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Default account has been changed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 
 		' Refresh all charts - especially Player charts
 		moOTUtility.RefreshCharts()
@@ -2055,7 +2081,7 @@ Partial Public Class CBrokerManager
 		'Parameters: oAccount -- Account that was removed
 		'Returns: Nothing
 		'*******************************************************************************
-		CLogUtils.LogIt(String.Format("Account has been removed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Account has been removed (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 
 		' Refresh all charts - especially Player charts
 		moOTUtility.RefreshCharts()
@@ -2068,7 +2094,7 @@ Partial Public Class CBrokerManager
 		'Returns: Nothing
 		'*******************************************************************************
 
-		CLogUtils.LogIt(String.Format("Account has been updated (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.Always)
+		CLogUtils.LogIt(String.Format("Account has been updated (Name: {0}, Cash: {1}, Equity: {2}, Buying Power: {3}, Margin: {4}).", oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin), CLogUtils.enuLogFrequency.enuNormal)
 	End Sub
 #End Region
 
@@ -2100,14 +2126,14 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
 			' Relayed only for accounts in mlistEliteAccounts whose stored flag is set; the save
 			' result is ignored. The last flag is True in lab mode.
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 	End Sub
 
@@ -2130,12 +2156,12 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 
 	End Sub
@@ -2156,15 +2182,15 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
 			' When present, the replaced order is sent before its replacement.
 			If oOrder.OrderBeingReplaced IsNot Nothing Then
-				moEliteTraderManager.SaveEliteTraderOrder(oOrder.OrderBeingReplaced, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+				moEliteTraderManager.SaveEliteTraderOrder(oOrder.OrderBeingReplaced, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 			End If
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 
 	End Sub
@@ -2185,11 +2211,11 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 	End Sub
 
@@ -2209,11 +2235,11 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 
 	End Sub
@@ -2234,11 +2260,11 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the order Elite Traders if elite traders are selected.
 		If AccountTradedIntoElite(oOrder.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LabMode), sError)
+			moEliteTraderManager.SaveEliteTraderOrder(oOrder, mlistEliteAccounts.Item(oOrder.AccountName), False, (goGlobals.Mode = enuMode.LAB_MODE), sError)
 		End If
 
 	End Sub
@@ -2264,7 +2290,7 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 
 	End Sub
 
@@ -2282,7 +2308,7 @@ Partial Public Class CBrokerManager
 		 COrderUtils.OrderEventToString(oOrder.OrderEvent), _
 		 COrderUtils.OrderTypeToString(oOrder.OrderType), _
 		 COrderUtils.OrderTIFToString(oOrder.TimeInForce), _
-		 oOrder.Token), CLogUtils.enuLogFrequency.Always)
+		 oOrder.Token), CLogUtils.enuLogFrequency.enuNormal)
 	End Sub
 #End Region
 
@@ -2309,18 +2335,18 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Make sure we notify the system we have a new position
 		If goEventProcessingManager IsNot Nothing Then
 			' Raises the symbol's data priority while a position is open, and PositionRemoved
 			' lowers it to Closed. Both are skipped when goEventProcessingManager is Nothing.
-			goIDataServer.SetSymbolPriority(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, "Position", CSymbol.enuSymbolPriority.Positioned)
+			goIDataServer.SetSymbolPriority(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, "Position", enuEventPriority.enuPriorityHighest)
 		End If
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 
 	End Sub
@@ -2347,16 +2373,16 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Lower the priority of the removed position
 		If goEventProcessingManager IsNot Nothing Then
-			goIDataServer.SetSymbolPriority(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, "Position", CSymbol.enuSymbolPriority.Closed)
+			goIDataServer.SetSymbolPriority(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, "Position", enuEventPriority.enuPriorityNone)
 		End If
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 
 	End Sub
@@ -2383,14 +2409,14 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		' Nothing is relayed when the current mode has no DefaultBroker.
 		If goBrokerManager.DefaultBroker Is Nothing Then Return
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 	End Sub
 
@@ -2417,7 +2443,7 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 	End Sub
 
@@ -2443,11 +2469,11 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 
 	End Sub
@@ -2473,11 +2499,11 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 	End Sub
 
@@ -2503,11 +2529,11 @@ Partial Public Class CBrokerManager
 		 oPosition.ExitPrice, _
 		 oPosition.EntryDate, _
 		 oPosition.ExitDate, _
-		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.Always)
+		 oPosition.RealizedPL), CLogUtils.enuLogFrequency.enuNormal)
 
 		'Save the position in Elite Traders if Elite traders are selected
 		If AccountTradedIntoElite(oPosition.AccountName) Then
-			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SimulationMode), sError)
+			moEliteTraderManager.SaveEliteTraderPosition(oPosition, mlistEliteAccounts.Item(oPosition.AccountName), False, (goGlobals.Mode = enuMode.SIMULATION_MODE), sError)
 		End If
 	End Sub
 #End Region
@@ -2523,7 +2549,7 @@ Partial Public Class CBrokerManager
 		' Only the first Delegates entry matters. A connected client refreshes its SDK collections
 		' and returns; a disconnected or missing one stops the scan.
 		For Each esType In anType
-			If esType = enumVBAScriptType.Delegates Then
+			If esType = enumVBAScriptType.enuStop Then
 				If moDefaultClient Is Nothing Then Exit For
 				If moDefaultClient.Connected Then
 					If moDefaultClient.TradePlanManager IsNot Nothing Then
@@ -2544,7 +2570,7 @@ Partial Public Class CBrokerManager
 
 	Private Sub VBAScriptDeleted(ByVal nType As enumVBAScriptType, ByVal sProgId As String) Implements IOTVBAScriptNotify.VBAScriptDeleted
 
-		If nType = enumVBAScriptType.Delegates Then
+		If nType = enumVBAScriptType.enuStop Then
 			If moDefaultClient Is Nothing Then Return
 			If moDefaultClient.Connected = False Then Return
 
@@ -2576,7 +2602,7 @@ Partial Public Class CBrokerManager
 
 	Private ReadOnly Property VBAScriptNotifyPriority() As enumNotifyPriority Implements IOTVBAScriptNotify.VBAScriptNotifyPriority
 		Get
-			Return enumNotifyPriority.High
+			Return enumNotifyPriority.enuHighest1
 		End Get
 	End Property
 
@@ -2584,7 +2610,7 @@ Partial Public Class CBrokerManager
 	''' <summary>
 	''' nType is not used; every call refreshes when the default client is connected.
 	''' </summary>
-	Public Sub DelegatesUpdated(ByVal nType As enuVBACompileProject)
+	Public Sub DelegatesUpdated(ByVal nType As enuVBACompileProject) Implements IOTVBAScriptNotify.DelegatesUpdated
 		'***********************************************************************
 		' Description:  Special code for the trade plans
 		' Parameters:   None
@@ -2611,7 +2637,7 @@ Partial Public Class CBrokerManager
 	'Parameters:
 	'Returns:
 	'*******************************************************************************
-	Public Sub CreateEliteTraderDeferred()
+	Public Sub CreateEliteTraderDeferred() Implements IBrokerManager.CreateEliteTraderDeferred
 		Dim sExtraInfo As String = String.Empty
 
 		Try
@@ -2778,7 +2804,7 @@ Partial Public Class CBrokerManager
 	''' never blocked here. For relayed accounts the server connection is validated first, which
 	''' also rebuilds the account map, and the server decides.
 	''' </summary>
-	Friend Function EliteSupportsOrder(ByVal sAccount As String, ByVal nOrderType As IOrder.enuOrderType, ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType, ByRef sReason As String) As Boolean
+	Friend Function EliteSupportsOrder(ByVal sAccount As String, ByVal nOrderType As IOrder.enuOrderType, ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType, ByRef sReason As String) As Boolean Implements IBrokerManager.EliteSupportsOrder
 		'***********************************************************************
 		' Description:  Strategy engine inquires if a order type can be handled by Elite
 		' Parameters:   local account name
@@ -2813,7 +2839,7 @@ Partial Public Class CBrokerManager
 	''' Returns False when the feature is not licensed, when the user declines to overwrite an
 	''' association, or when the server call throws. A server error is shown whatever bFromUI is.
 	''' </summary>
-	Public Function EnableTradeView(ByVal bEnable As Boolean, ByVal bFromUI As Boolean) As Boolean
+	Public Function EnableTradeView(ByVal bEnable As Boolean, ByVal bFromUI As Boolean) As Boolean Implements IBrokerManager.EnableTradeView
 		'******************************************************************************
 		'Description: Attempts to enable the ability for a player to make trader view trades
 		'Parameters: bEnable -- Flag indicates we are either turning on or off a view
@@ -2894,7 +2920,7 @@ Partial Public Class CBrokerManager
 		End Try
 	End Function
 
-	Friend ReadOnly Property TradeViewEnabled() As Boolean
+	Friend ReadOnly Property TradeViewEnabled() As Boolean Implements IBrokerManager.TradeViewEnabled
 		'******************************************************************************
 		'Description: if TradeView flag is on
 		'Parameters: none
@@ -3014,7 +3040,7 @@ Partial Public Class CBrokerManager
 		   mlistEliteAccounts.ContainsKey(sAccount) = False Then Return False
 
 		'Enabled for only the live broker.
-		If goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LabMode Then
+		If goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LAB_MODE Then
 
 			Dim sIniFile As String
 
@@ -3188,9 +3214,9 @@ Partial Public Class CBrokerManager
 		If mbDisposed Then Return Nothing
 
 		Select Case moOTUtility.Mode
-		Case enuMode.GameMode
+		Case enuMode.GAME_MODE
 			Return moGameControl.Client.TradePlanManager
-		Case enuMode.LabMode
+		Case enuMode.LAB_MODE
 			Return moLabControl.Client.TradePlanManager
 		Case Else
 			If moDefaultClient IsNot Nothing AndAlso moDefaultClient.Connected Then

@@ -11,8 +11,6 @@ Imports VelnoMex.CADOConnection
 Imports VelnoMex.CDBUtils
 
 <ComClass("52BB6A22-7424-47EA-8AC4-1390469BBA72", "938B8C9A-25F6-42A5-8BD8-5C16312A7EE0")> _
-<ClassInterface(ClassInterfaceType.None)> _
-<Guid("52BB6A22-7424-47EA-8AC4-1390469BBA72")> _
 Public Class CBrokerSettings
     Implements IDisposable
 
@@ -30,6 +28,24 @@ Public Class CBrokerSettings
 
     Private moBrokerageDB As CADOConnection
     Private mbOwnDatabase As Boolean
+
+    ''' <summary>
+    ''' The settings kept in the Brokerage database at sDBPath (its Brokers table and INI): opens a
+    ''' connection of its own, closed by Dispose, and makes the Brokers table when it is missing.
+    ''' </summary>
+    Public Sub New(ByVal sDBPath As String)
+        moBrokerageDB = New CADOConnection
+        moBrokerageDB.Open(CADOConnection.FormatDSNJET(sDBPath))
+        mbOwnDatabase = True
+        CreateTables()
+    End Sub
+
+    ''' <summary>
+    ''' The settings of the program's Brokerage database (CDBUtils.BrokerageDBPath).
+    ''' </summary>
+    Public Sub New()
+        Me.New(VelnoMex.CDBUtils.BrokerageDBPath())
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Dim sNatStack As String = String.Empty

@@ -382,8 +382,8 @@ Public Class CDataManager
             ' Reloads when the requested series is missing, or the daily series is missing or
             ' empty, even if the requested series already has records.
             If oRTData.DP(nPeriodicity, nCompression) Is Nothing OrElse _
-            oRTData.DP(enuPeriodicity.Day, 1) Is Nothing OrElse _
-                oRTData.DP(enuPeriodicity.Day, 1).NumRec = 0 Then
+            oRTData.DP(enuPeriodicity.enuPeriodDaily, 1) Is Nothing OrElse _
+                oRTData.DP(enuPeriodicity.enuPeriodDaily, 1).NumRec = 0 Then
 
                 'Load Data
                 If (goWorld Is Nothing AndAlso goProfile Is Nothing) Then Return Nothing
@@ -391,14 +391,14 @@ Public Class CDataManager
                 ' Group and Portfolio symbols load with an empty path. Other symbols load only
                 ' when the symbol record has a "Path" field, using its "source" value. Otherwise
                 ' nothing is loaded here.
-                If nSymbolType = enuSymbolType.Group OrElse _
-                   nSymbolType = enuSymbolType.Portfolio Then
-                    oRTData.LoadData("")
+                If nSymbolType = enuSymbolType.enuSymbolTypeGroup OrElse _
+                   nSymbolType = enuSymbolType.enuSymbolTypeComposite Then
+                    oRTData.LoadData("", 0)
                 Else
                     'Hybrid
                     oSymbol = moSignalWatch.GetSymbol(oRTData.Symbol, oRTData.Country)
                     If Not oSymbol Is Nothing Then
-                        If oSymbol.FieldExists("Path") Then
+                        If oSymbol.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
                             oRTData.LoadData(oSymbol.GetString("Path"), CShort(oSymbol.GetLong("source")))
                         End If
                         oSymbol.Dispose()
@@ -411,7 +411,7 @@ Public Class CDataManager
                 'Check if data is loaded
                 If oDP.NumRec = 0 Then
                     'Load Data
-                    Call oRTData.LoadData("")
+                    Call oRTData.LoadData("", 0)
                     oDP = CType(oRTData.DP(nPeriodicity, nCompression), CNSDPBase)
                 End If
             End If
@@ -454,15 +454,15 @@ Public Class CDataManager
                     ' a trade date.
                     dTimeStamp = Now.AddMinutes(1)
                 Else
-                    dTimeStamp = oRTData.TradePeriodPC(enuPeriodicity.Minute, 1).MakeTradeDate(Now.AddMinutes(1))
+                    dTimeStamp = oRTData.TradePeriodPC(enuPeriodicity.enuPeriodMinutes, 1).MakeTradeDate(Now.AddMinutes(1))
                 End If
             Else
                 ' End-of-day values need the daily series, so it is loaded from the symbol's
                 ' "Path" when absent. GetEODSingle sets dTimeStamp.
-                If oRTData.DP(enuPeriodicity.Day, 1) Is Nothing Then
+                If oRTData.DP(enuPeriodicity.enuPeriodDaily, 1) Is Nothing Then
                     oSymbol = moSignalWatch.GetSymbol(oRTData.Symbol, oRTData.Country)
                     If (Not oSymbol Is Nothing) Then
-                        If oSymbol.FieldExists("Path") Then
+                        If oSymbol.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
                             oRTData.LoadData(oSymbol.GetString("Path"), CShort(oSymbol.GetLong("source")))
                         End If
                         oSymbol.Dispose()
@@ -497,7 +497,7 @@ Public Class CDataManager
         If bBroker AndAlso oDP.Period.Calculated Then
             'Broker Module
             'The last close is obtained with the base periodicity
-            oDPBase = oDP.GetDP(enuDPConfirmation.Actual, _
+            oDPBase = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, _
                                        oDP.Period.BasePeriodicity, _
                                        oDP.Period.BaseCompression)
             If oDPBase Is Nothing Then
@@ -512,13 +512,13 @@ Public Class CDataManager
         ' In these modes the last bar is the final record. For example, NumRec = 250 gives nEndRec
         ' = 249. The close comes from the final record of oDPBase, which can hold a different
         ' number of records.
-        If (goGlobals.Mode = enuMode.Historical Or goGlobals.Mode = enuMode.LabProMBT Or _
-            goGlobals.Mode = enuMode.LabProNT8 Or goGlobals.Mode = enuMode.LabPro) Then
+        If (goGlobals.Mode = enuMode.LAB_MODE Or goGlobals.Mode = enuMode.LAB_MODE Or _
+            goGlobals.Mode = enuMode.LAB_MODE Or goGlobals.Mode = enuMode.LAB_MODE) Then
             nEndRec = oDP.NumRec - 1
             dEndDate = oDP.Date(nEndRec)
 
             dLastClose = oDPBase.Close(oDPBase.NumRec - 1)
-        ElseIf (goGlobals.Mode = enuMode.Lab) Then
+        ElseIf (goGlobals.Mode = enuMode.LAB_MODE) Then
             dtDate = goGlobals.LabMarketDate
 
             ' Non-time-based series are matched by bar close date and time-based ones by bar date.
@@ -545,7 +545,7 @@ Public Class CDataManager
                     dLastClose = oDPBase.Close(nSkipNoTradeAdjust)
 
             End If
-        ElseIf (goGlobals.Mode = enuMode.Game) Then
+        ElseIf (goGlobals.Mode = enuMode.GAME_MODE) Then
             dtDate = goGlobals.GameMarketDate
             If Not oDP.Period.TimeBased Then
                 nEndRec = oDP.FindRecordByCloseDate(dtDate)
@@ -615,8 +615,8 @@ Public Class CDataManager
         ' the field interests.
         If Not mcolDataObjects.ContainsKey(sKey) Then
             oRTData = moSignalWatch.GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, Me, Me)
-            oRTData.AddFieldInterest(enuField.QTime)
-            oRTData.AddFieldInterest(enuField.LastQuote)
+            oRTData.AddFieldInterest(enuField.enuFieldTradeTime)
+            oRTData.AddFieldInterest(enuField.enuFieldLast)
             mcolDataObjects.Add(sKey, oRTData)
         End If
     End Sub

@@ -1,5 +1,5 @@
 Imports VelnoMex
-Imports COTUtility
+Imports VTBrokerageEngine110.COTUtility
 
 Friend Class CEliteAccountManager
 

@@ -168,7 +168,7 @@ Friend Class CEliteTraderManager
 
     Friend Sub InitializeStrategyRunner(ByVal bForce As Boolean)
         Dim oMode As modCommDataFeed.enuDataMode
-        oMode = If(goGlobals.ServerGameMode, modCommDataFeed.enuDataMode.DebugServer, modCommDataFeed.enuDataMode.Server)
+        oMode = If(goGlobals.ServerGameMode, modCommDataFeed.enuDataMode.enuTradingGame, modCommDataFeed.enuDataMode.enuOmniVestPublisher)
 
         If goStrategyRunnerAPI IsNot Nothing AndAlso goStrategyRunnerAPI.Mode = oMode AndAlso bForce = False Then Return
 
@@ -519,7 +519,7 @@ Friend Class CEliteTraderManager
     Public Function ValidateConnection(ByRef sError As String) As Boolean
         If goGlobals.OmniVestPublisher OrElse goGlobals.TradeViewFeature Then
             Dim oMode As modCommDataFeed.enuDataMode
-            oMode = If(goGlobals.ServerGameMode, modCommDataFeed.enuDataMode.DebugServer, modCommDataFeed.enuDataMode.Server)
+            oMode = If(goGlobals.ServerGameMode, modCommDataFeed.enuDataMode.enuTradingGame, modCommDataFeed.enuDataMode.enuOmniVestPublisher)
 
             If goStrategyRunnerAPI IsNot Nothing AndAlso goStrategyRunnerAPI.Connected AndAlso goStrategyRunnerAPI.Mode = oMode Then
                 'Do nothing
@@ -565,7 +565,7 @@ Friend Class CEliteTraderManager
                     Thread.Sleep(100)
                 End If
             Catch ex As Exception
-                CLogUtils.LogIt("EliteTrader: Processing Queue Thread Exception: " & ex.Message)
+                CLogUtils.LogIt("EliteTrader: Processing Queue Thread Exception: " & ex.Message, CLogUtils.enuLogFrequency.enuNormal)
             End Try
         Loop Until mbExit = True
 
@@ -740,7 +740,7 @@ Friend Class CEliteTraderManager
 
                                 If buttonResult = DialogResult.Yes Then
                                     For Each order As PublisherOrder In checkOpenPositionsResult.LiveOrdersOnServerButNotOnClient
-                                        order.Event = IOrder.enuOrderEvent.Cancelled
+                                        order.Event = IOrder.enuOrderEvent.enuOrderCanceled
                                         goStrategyRunnerAPI.PublishOrder(order, False, True)
                                     Next
                                     MessageBox.Show( _
@@ -757,7 +757,7 @@ Friend Class CEliteTraderManager
 
                     Catch ex As Exception
                         sExceptionText = ex.Message
-                        CLogUtils.LogIt(String.Format("{0}/{1} (Trial={2}): Failed to verify the open positions with the Elite server, Error: {3})", oMsg.sBroker, oMsg.sAccount, nRetry, ex.ToString))
+                        CLogUtils.LogIt(String.Format("{0}/{1} (Trial={2}): Failed to verify the open positions with the Elite server, Error: {3})", oMsg.sBroker, oMsg.sAccount, nRetry, ex.ToString), CLogUtils.enuLogFrequency.enuNormal)
                         Continue For
                     End Try
 
@@ -776,10 +776,10 @@ Friend Class CEliteTraderManager
 
             Case enuEliteTraderMethod.enuSaveOrder
                 With oMsg.oOrder
-                    If bHistorical = True And .Event = IOrder.enuOrderEvent.Rejected Then
+                    If bHistorical = True And .Event = IOrder.enuOrderEvent.enuOrderRejected Then
                         CLogUtils.LogIt(String.Format("{0}, {1}: Failed to save OmniVest order (System Id: {2}, Order Number: {3}, Quantity: {4}, Order Event: {5}, Order Type: {6}, Order TIF: {7}, Error: {8})", _
                             .Symbol.Symbol, .Symbol.Exchange, .StrategyId, "n/a", .Quantity, COrderUtils.OrderEventToString(.Event), _
-                            COrderUtils.OrderTypeToString(.Type), COrderUtils.OrderTIFToString(.TIF), "Rejected historical orders are being nfiltered out."))
+                            COrderUtils.OrderTypeToString(.Type), COrderUtils.OrderTIFToString(.TIF), "Rejected historical orders are being nfiltered out."), CLogUtils.enuLogFrequency.enuNormal)
                         Return True
                     End If
                 End With
@@ -796,7 +796,7 @@ Friend Class CEliteTraderManager
                         sExceptionText = ex.Message
                         CLogUtils.LogIt(String.Format("{0}, {1} (Trial={9}): Failed to save OmniVest order (Account Name: {2}, Order Number: {3}, Quantity: {4}, Order Event: {5}, Order Type: {6}, Order TIF: {7}, Error: {8})", _
                             oMsg.oOrder.Symbol, oMsg.oOrder.Symbol.Exchange, oMsg.sAccount, "N/A", oMsg.oOrder.Quantity, COrderUtils.OrderEventToString(oMsg.oOrder.Event), _
-                            oMsg.oOrder.Type, COrderUtils.OrderTIFToString(oMsg.oOrder.TIF), ex.ToString, nRetry))
+                            oMsg.oOrder.Type, COrderUtils.OrderTIFToString(oMsg.oOrder.TIF), ex.ToString, nRetry), CLogUtils.enuLogFrequency.enuNormal)
                         Continue For
                     End Try
 
@@ -832,7 +832,7 @@ Friend Class CEliteTraderManager
                         Catch ex As Exception
                             sExceptionText = ex.Message
                             CLogUtils.LogIt(String.Format("{0}, {1} (Trial={5}): Failed to save OmniVest position (Account Name: {2}, Quantity: {3}, Error: {4})", _
-                                .Symbol.Symbol, .Symbol.Exchange, oMsg.sAccount, .CloseableQuantity, ex.ToString, nRetry))
+                                .Symbol.Symbol, .Symbol.Exchange, oMsg.sAccount, .CloseableQuantity, ex.ToString, nRetry), CLogUtils.enuLogFrequency.enuNormal)
                             Continue For
                         End Try
 
@@ -861,7 +861,7 @@ Friend Class CEliteTraderManager
                             Log("######################### Order={0}, Position={1}: Order and Position successfully sent to OmniVest server.", oMsg.oOrder.ShortDescription(oMsg.sAccount), oMsg.oPosition.ShortDescription(oMsg.sAccount))
                         Catch ex As Exception
                             sExceptionText = ex.Message
-                            CLogUtils.LogIt(String.Format("ORDER {0}, POSITION {1} (Trial={2}): Failed to send the OmniVest order and position, Error: {3}", oMsg.oOrder.ShortDescription(oMsg.sAccount), oMsg.oPosition.ShortDescription(oMsg.sAccount), nRetry, ex.ToString))
+                            CLogUtils.LogIt(String.Format("ORDER {0}, POSITION {1} (Trial={2}): Failed to send the OmniVest order and position, Error: {3}", oMsg.oOrder.ShortDescription(oMsg.sAccount), oMsg.oPosition.ShortDescription(oMsg.sAccount), nRetry, ex.ToString), CLogUtils.enuLogFrequency.enuNormal)
                             Continue For
                         End Try
 
@@ -964,8 +964,8 @@ Friend Class CEliteTraderManager
 
             omniVestOrder.LastPrice = CDec(.LastPrice)
 
-            If .OrderAction = IOrder.enuOrderAction.Buy OrElse _
-                .OrderAction = IOrder.enuOrderAction.Short Then
+            If .OrderAction = IOrder.enuOrderAction.enuBuy OrElse _
+                .OrderAction = IOrder.enuOrderAction.enuSellShort Then
                 omniVestOrder.Index = 0
             Else
                 omniVestOrder.Index = 1

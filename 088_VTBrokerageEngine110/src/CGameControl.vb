@@ -118,13 +118,13 @@ Friend Class CGameControl
         ' Every commission rate is zero, so game trades change cash only by price.
         oCommissions = New CCommissions()
         oCommissions.CommissionStocks = 0.0#
-        oCommissions.CommissionTypeStocks = enuCalculationMethod.PerShare
-        oCommissions.CommissionReferenceStocks = enuCommissionReference.Share
+        oCommissions.CommissionTypeStocks = enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract
         oCommissions.CommissionFunds = 0.0#
-        oCommissions.CommissionTypeFunds = enuCalculationMethod.PerShare
+        oCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
         oCommissions.CommissionFutures = 0.0#
-        oCommissions.CommissionTypeFutures = enuCalculationMethod.PerShare
-        oCommissions.CommissionReferenceFutures = enuCommissionReference.Share
+        oCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
         oCommissions.CommissionOptionsPerContract = 0.0#
         oCommissions.CommissionOptionsPerTrade = 0.0#
 
@@ -132,7 +132,7 @@ Friend Class CGameControl
         ' After this, the history holds exactly one entry: the starting capital as a money
         ' transfer.
         oAccount.ClearTransactions()
-        oAccount.AddTransaction(dGameDate, IAccount.enuTransactionType.MoneyTransfer, dStartingCapital, "")
+        oAccount.AddTransaction(dGameDate, IAccount.enuTransactionType.enuDeposit, dStartingCapital, "")
         oAccountDatabase.Update(oAccount)
 
         oOrderDatabase.Dispose()
@@ -214,7 +214,7 @@ Friend Class CGameControl
                 ' A positive closeable quantity is long, a negative one is short, and zero counts
                 ' as neither. Example: 100 shares long at 20 with 50 realized adds 2050.
                 If oPosition.CloseableQuantity > 0 Then 'long
-                    If oPosition.SymbolType = enuSymbolType.Futures Then 'realized PL for long futures not currently posted to current cash
+                    If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture Then 'realized PL for long futures not currently posted to current cash
                         dLongs += oPosition.RealizedPL
                     Else
                         dLongs += (oPosition.EntryPrice * oPosition.CloseableQuantity + oPosition.RealizedPL)
@@ -224,7 +224,7 @@ Friend Class CGameControl
                 ' The quantity is negative here, so dShorts goes negative. Example: -100 at 20
                 ' with 50 realized adds -2000 - 50 = -2050.
                 If oPosition.CloseableQuantity < 0 Then 'short
-                    If oPosition.SymbolType = enuSymbolType.Futures Then
+                    If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
                         dShorts += oPosition.RealizedPL
                     Else
                         dShorts += (oPosition.EntryPrice * oPosition.CloseableQuantity - oPosition.RealizedPL)
@@ -232,7 +232,7 @@ Friend Class CGameControl
                 End If
 
                 ' Futures margin is summed whatever the position's side or quantity.
-                If oPosition.SymbolType = enuSymbolType.Futures Then
+                If oPosition.SymbolType = enuSymbolType.enuSymbolTypeFuture Then
                     dMargin += oPosition.Margin
                 End If
             Next

@@ -45,7 +45,7 @@ Friend Partial Class CLabControl
     ''' </summary>
     Private Sub IDisposable_Dispose() Implements ILabControl.Dispose
 
-        EndLabSession()
+        ILabControl_EndLabSession()
         moDataManager = Nothing
         moAnalyzeManager = Nothing
         moPaperClient = Nothing
@@ -70,13 +70,13 @@ Friend Partial Class CLabControl
         znOMI.MinCommissionEnabled = False
         znOMI.IncrementalCommissionEnabled = False
         znOMI.CommissionStocks = 0.01
-        znOMI.CommissionTypeStocks = ZenveLor.enuCalculationMethod.cmCalcFixedPerUnit
-        znOMI.CommissionReferenceStocks = enuCommissionReference.cmRefAbsValue
+        znOMI.CommissionTypeStocks = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        znOMI.CommissionReferenceStocks = enuCommissionReference.enuShareContract
         znOMI.CommissionFunds = 0
-        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.cmCalcFixedPerUnit
+        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
         znOMI.CommissionFutures = 2
-        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.cmCalcFixedPerUnit
-        znOMI.CommissionReferenceFutures = enuCommissionReference.cmRefAbsValue
+        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        znOMI.CommissionReferenceFutures = enuCommissionReference.enuShareContract
         znOMI.CommissionOptionsPerContract = 0.05
         znOMI.CommissionOptionsPerTrade = 0
 
@@ -210,7 +210,7 @@ AnalyzeSymbols:
             ' Exercise orders are left for the next loop, so their underlyers are queued after
             ' those of all other orders.
             Select Case oOrder.OrderAction
-                Case IOrder.enuOrderAction.cmExerciseLong, IOrder.enuOrderAction.cmExerciseShort
+                Case IOrder.enuOrderAction.enuNoAction, IOrder.enuOrderAction.enuNoAction
                     'Do nothing
 
                 Case Else
@@ -242,8 +242,8 @@ AnalyzeSymbols:
 
         ' all symbols involved in exercise orders
         For Each oOrder In moPaperClient.OpenOrderCollection.Orders
-            If oOrder.OrderAction = IOrder.enuOrderAction.cmExerciseLong OrElse _
-                    oOrder.OrderAction = IOrder.enuOrderAction.cmExerciseShort Then
+            If oOrder.OrderAction = IOrder.enuOrderAction.enuNoAction OrElse _
+                    oOrder.OrderAction = IOrder.enuOrderAction.enuNoAction Then
                 sKey = Me.CollectionKey(oOrder.UnderlyerSymbol, oOrder.UnderlyerCountry, oOrder.UnderlyerExchange, oOrder.UnderlyerSymbolType)
 
                 If htSymbols.Contains(sKey) = False Then
@@ -379,7 +379,7 @@ AnalyzeSymbols:
 
                         ' The close is narrowed to Single, so prices beyond about seven
                         ' significant digits are rounded.
-                        oAlert.CheckAlert(CSng(dLastBarClose), dLastBarDate, enuMode.cmHistorical)
+                        oAlert.CheckAlert(CSng(dLastBarClose), dLastBarDate, enuMode.LAB_MODE)
                     End If
                 End If
             Next

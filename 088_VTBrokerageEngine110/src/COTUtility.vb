@@ -80,7 +80,7 @@ Partial Public Class COTUtility
        ''' Afterwards, members that use them fail with a null reference. Only RelayEliteConnection
        ''' checks the engine for Nothing, and ResetOpenPositions checks only the cache.
        ''' </summary>
-       Public Sub Dispose()
+       Public Sub Dispose() Implements IDisposable.Dispose
            Dim sError As String = String.Empty
 
            Try
@@ -375,14 +375,14 @@ Partial Public Class COTUtility
        ''' EliteAccount. When a failure is caught and logged, the function returns False and the
        ''' ByRef values may be left unassigned.
        ''' </summary>
-       Public Function GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByRef sEliteAccount As String, ByRef nEliteAccountID As Integer, ByRef bTradeView As Boolean) As Boolean
+       Public Function GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByRef sEliteAccount As String, ByRef nEliteAccountID As Integer, ByRef bTradeView As Boolean) As Boolean Implements ZenveLor.IOTUtility.GetSendTradesToElite
 
            Dim sError As String = String.Empty
 
            Try
                Dim sSendKey As EliteAccount = Nothing
 
-               sSendKey = moEliteAccountSettings.Item(sBroker, sAccountName)
+               sSendKey = moEliteAccountSettings.SendTrades(sBroker, sAccountName)
 
                sEliteAccount = sSendKey.sEliteAccount
                nEliteAccountID = sSendKey.nAccountID
@@ -402,7 +402,7 @@ Partial Public Class COTUtility
        ''' the structure is a value type, all four fields are replaced together, never merged with
        ''' earlier settings.
        ''' </summary>
-       Public Sub SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal sEliteAccount As String, ByVal nEliteAccountID As Integer, ByVal bSend As Boolean, ByVal bTradeView As Boolean)
+       Public Sub SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal sEliteAccount As String, ByVal nEliteAccountID As Integer, ByVal bSend As Boolean, ByVal bTradeView As Boolean) Implements ZenveLor.IOTUtility.SetSendTradesToElite
            Dim sError As String = String.Empty
 
            Try
@@ -413,7 +413,7 @@ Partial Public Class COTUtility
                sSendKey.nAccountID = nEliteAccountID
                sSendKey.bTradeView = bTradeView
 
-               moEliteAccountSettings.Item(sBroker, sAccountName) = sSendKey
+               moEliteAccountSettings.SendTrades(sBroker, sAccountName) = sSendKey
 
            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
@@ -444,7 +444,7 @@ Partial Public Class COTUtility
            ' Only the Stops type fills the arrays. Any other type leaves nCount at 0 and returns
            ' an empty list.
            Select Case nType
-               Case ZenveLor.IOTUtility.enuSDKCollectionType.Stops
+               Case ZenveLor.IOTUtility.enuSDKCollectionType.enuStops
                    nCount = moSignalWatch.GetAllStops(sNames, sTypes)
            End Select
 
@@ -464,7 +464,7 @@ Partial Public Class COTUtility
        End Function
 
        Public Sub RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, _
-                               ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType)
+                               ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType) Implements ZenveLor.IOTUtility.RefreshChart
            Dim sError As String = String.Empty
 
            Try
@@ -478,7 +478,7 @@ Partial Public Class COTUtility
 
        End Sub
 
-       Public Sub RefreshCharts()
+       Public Sub RefreshCharts() Implements ZenveLor.IOTUtility.RefreshCharts
            Dim sError As String = String.Empty
 
            Try
@@ -572,7 +572,7 @@ Partial Public Class COTUtility
        ''' </summary>
        Public Function SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, _
                                    ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal nPeriodicity As ZenveLor.enuPeriodicity, _
-                                   ByVal nCompression As Short, ByVal oGraph As ZenveLor.IOTGraph) As Boolean
+                                   ByVal nCompression As Short, ByVal oGraph As ZenveLor.IOTGraph) As Boolean Implements ZenveLor.IOTUtility.SelectGraph
 
            Dim sError As String = String.Empty
 
@@ -593,7 +593,7 @@ Partial Public Class COTUtility
        ''' When a failure is caught and logged, either ByRef value may keep what the caller passed
        ''' in.
        ''' </summary>
-       Public Sub GetCurrentPC(ByRef nPeriodicity As ZenveLor.enuPeriodicity, ByRef nCompression As Short)
+       Public Sub GetCurrentPC(ByRef nPeriodicity As ZenveLor.enuPeriodicity, ByRef nCompression As Short) Implements ZenveLor.IOTUtility.GetCurrentPC
            Dim sError As String = String.Empty
 
            Try
@@ -641,7 +641,7 @@ Partial Public Class COTUtility
            Return nSet
        End Function
 
-       Public Sub SetBroker(ByVal sBroker As String)
+       Public Sub SetBroker(ByVal sBroker As String) Implements ZenveLor.IOTUtility.SetBroker
            Dim sError As String = String.Empty
 
            Try
@@ -661,7 +661,7 @@ Partial Public Class COTUtility
        Private Function IOTUtility_SimMode() As Boolean Implements ZenveLor.IOTUtility.SimMode
            ' Both Simulation and MBTLab count as simulated here. Or evaluates both sides, so Mode
            ' is read twice.
-           Return (moSignalWatch.Mode = ZenveLor.enuMode.Simulation Or moSignalWatch.Mode = ZenveLor.enuMode.MBTLab)
+           Return (moSignalWatch.Mode = ZenveLor.enuMode.SIMULATION_MODE Or moSignalWatch.Mode = ZenveLor.enuMode.LAB_MODE)
        End Function
 
        Private Sub IOTUtility_RefreshRowFL(ByVal sSymbol As String) Implements ZenveLor.IOTUtility.RefreshRowFL
@@ -684,7 +684,7 @@ Partial Public Class COTUtility
            ' In simulation or lab mode the engine's periodicity and compression are left
            ' unchanged. Otherwise they are switched only when they differ from the main values in
            ' goGlobals, which avoids a needless switch before replacing the chart.
-           If Not SimMode() Then
+           If Not IOTUtility_SimMode() Then
                If goGlobals.MainPeriodicity <> nPeriodicity OrElse goGlobals.MainCompression <> nCompression Then
                    moSignalWatch.PeriodicityCompression(nPeriodicity, nCompression)
                End If
@@ -703,7 +703,7 @@ Partial Public Class COTUtility
            moSignalWatch.NotificationsAlert(bEnable)
        End Sub
 
-       Public Sub PerformDalrizaSubCheck()
+       Public Sub PerformDalrizaSubCheck() Implements ZenveLor.IOTUtility.PerformDalrizaSubCheck
            Dim sError As String = String.Empty
 
            Try
@@ -716,7 +716,7 @@ Partial Public Class COTUtility
            End Try
        End Sub
 
-       Public Sub RefreshBrokerList()
+       Public Sub RefreshBrokerList() Implements ZenveLor.IOTUtility.RefreshBrokerList
            Dim sError As String = String.Empty
 
            Try
@@ -747,7 +747,7 @@ Partial Public Class COTUtility
        ''' SetFLPositionValue for every symbol counts as a change and is pushed again instead of
        ''' being skipped as unchanged. Returns False when a failure is caught and logged.
        ''' </summary>
-       Public Function ResetOpenPositions() As Boolean
+       Public Function ResetOpenPositions() As Boolean Implements ZenveLor.IOTUtility.ResetOpenPositions
            Dim sError As String = String.Empty
 
            Try
@@ -767,7 +767,7 @@ Partial Public Class COTUtility
        ''' Works out a sign for a position and pushes it to the engine's "Pos" field and to
        ''' goWorld.SetPosition, only when it differs from the last value stored for that underlyer.
        ''' </summary>
-       Public Sub SetFLPositionValue(ByVal oPosition As ZenveLor.IPosition)
+       Public Sub SetFLPositionValue(ByVal oPosition As ZenveLor.IPosition) Implements ZenveLor.IOTUtility.SetFLPositionValue
            Dim sError As String = String.Empty
 
            Try
@@ -778,7 +778,7 @@ Partial Public Class COTUtility
                ' In MBTree mode the position column is never written and nothing is cached. The
                ' mode comes from the Mode property, which returns its default value after a
                ' logged failure.
-               If Mode = ZenveLor.enuMode.MBTree Then Exit Sub
+               If Mode = ZenveLor.enuMode.MARKET_MODE Then Exit Sub
 
                ' Aggregate quantity is preferred. Closeable quantity is used only when the
                ' aggregate is exactly zero. For example, aggregate 0 and closeable -200 gives
@@ -863,7 +863,7 @@ Partial Public Class COTUtility
        ''' Charts are refreshed after both reconnect and disconnect, so they reflect the new broker
        ''' state either way.
        ''' </summary>
-       Public Sub RelayBrokerConnection(ByVal bConnection As Boolean)
+       Public Sub RelayBrokerConnection(ByVal bConnection As Boolean) Implements ZenveLor.IOTUtility.RelayBrokerConnection
            Dim sError As String = String.Empty
 
            Try
@@ -878,7 +878,7 @@ Partial Public Class COTUtility
            End Try
        End Sub
 
-       Public Sub RelayEliteConnection(ByVal bConnection As Boolean)
+       Public Sub RelayEliteConnection(ByVal bConnection As Boolean) Implements ZenveLor.IOTUtility.RelayEliteConnection
            Dim sError As String = String.Empty
 
            Try
@@ -897,7 +897,7 @@ Partial Public Class COTUtility
        ''' <summary>
        ''' Returns False when the check fails and the failure is caught and logged.
        ''' </summary>
-       Public Function DoBrokerageAgreementCheck() As Boolean
+       Public Function DoBrokerageAgreementCheck() As Boolean Implements ZenveLor.IOTUtility.DoBrokerageAgreementCheck
            Dim sError As String = String.Empty
            Dim bResults As Boolean
            Try
@@ -1009,7 +1009,7 @@ Partial Public Class COTUtility
            Get
                ' Only Simulation uses the lab profile name. MBTLab takes the regular ProfileName,
                ' even though SimMode treats it as simulated.
-               If moSignalWatch.Mode <> ZenveLor.enuMode.Simulation Then
+               If moSignalWatch.Mode <> ZenveLor.enuMode.SIMULATION_MODE Then
                    IOTUtility_ProfileName = moSignalWatch.ProfileName
                Else
                    IOTUtility_ProfileName = moSignalWatch.NewLabProfileName

@@ -383,7 +383,7 @@ Friend Class CReporting
                         aoOrders(nCount).sSymbol = ""
                         aoOrders(nCount).sCountry = ""
                         aoOrders(nCount).sExchange = ""
-                        aoOrders(nCount).nSymbolType = ZenveLor.enuSymbolType.NoType
+                        aoOrders(nCount).nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeInvalid
                         aoOrders(nCount).dPriceFactor = 0
                         aoOrders(nCount).dMargin = 1
                         aoOrders(nCount).bLong = True
@@ -396,9 +396,9 @@ Friend Class CReporting
                         ' Deposits add cash and withdrawals and interest charges remove it. Any
                         ' other type leaves fInvestment at its default.
                         Select Case oTransaction.nTransType
-                            Case ZenveLor.IAccount.enuTransactionType.Deposit : aoOrders(nCount).fInvestment = oTransaction.dAmount
-                            Case ZenveLor.IAccount.enuTransactionType.Withdrawal, _
-                                ZenveLor.IAccount.enuTransactionType.InterestCharge : aoOrders(nCount).fInvestment = oTransaction.dAmount * -1
+                            Case ZenveLor.IAccount.enuTransactionType.enuDeposit : aoOrders(nCount).fInvestment = oTransaction.dAmount
+                            Case ZenveLor.IAccount.enuTransactionType.enuWithdrawal, _
+                                ZenveLor.IAccount.enuTransactionType.enuFee : aoOrders(nCount).fInvestment = oTransaction.dAmount * -1
                         End Select
 
                         If oTransaction.dTransDate < dMinDate Then

@@ -97,6 +97,14 @@ Public Class CVTAlert
     End Sub
 
     ''' <summary>
+    ''' An alert without a manager (the older CAlertManager and its CAlertData store make them so):
+    ''' it has no live data of its own and tells nobody when it fires; its owner reads Fired.
+    ''' </summary>
+    Public Sub New()
+        Me.New(Nothing)
+    End Sub
+
+    ''' <summary>
     ''' Returning Nothing gives the remoted object an unlimited lease, so Remoting does not
     ''' disconnect it when a lease runs out.
     ''' </summary>
@@ -116,7 +124,7 @@ Public Class CVTAlert
     Public Sub SetAlertSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As ZenveLor.enuSymbolType)
         Dim sNativeInfo As String = String.Empty
         Try
-            moRTData = CType(moAlertManager.GetRTData(sSymbol, sCountry, sExchange, nType), ZenveLor.IOTRTData)
+            If moAlertManager IsNot Nothing Then moRTData = CType(moAlertManager.GetRTData(sSymbol, sCountry, sExchange, nType), ZenveLor.IOTRTData)
             If (moRTData Is Nothing) Then
                 msSymbol = sSymbol
                 msCountry = sCountry
@@ -225,7 +233,7 @@ Public Class CVTAlert
 
     End Property
 
-    Public Property AlertPatterns() As String()
+    Public Property AlertPatterns() As String() Implements IAlert.AlertPatterns
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -242,7 +250,7 @@ Public Class CVTAlert
 
     End Property
 
-    Public Property Strategy() As String
+    Public Property Strategy() As String Implements IAlert.Strategy
 
         Get
             Dim sNativeInfo As String = String.Empty
@@ -527,7 +535,7 @@ Public Class CVTAlert
                 ' and the trigger test below still runs against the new limit.
                 If (mbPriceAbove And nBand < Band) Or (mbPriceAbove = False And nBand > Band) Then
                     mfLastLimit = fPriceLimit
-                    moAlertManager.AlertFired(Me)
+                    If moAlertManager IsNot Nothing Then moAlertManager.AlertFired(Me)
                 End If
             Else
                 mfLastLimit = CalcTrendlineLimit(dTradeTime)
@@ -540,7 +548,7 @@ Public Class CVTAlert
                 ' Assigning to the function name holds True as the result; AlertFired is still
                 ' called after it.
                 CheckAlert = True
-                moAlertManager.AlertFired(Me)
+                If moAlertManager IsNot Nothing Then moAlertManager.AlertFired(Me)
             End If
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -637,7 +645,7 @@ Public Class CVTAlert
     'This function is called whenever data has changed.
     Private Sub NotifyChange(ByVal oData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
         ' Only new-bar messages are handled, and they are passed on with a bar count of 0.
-        If nMessage = enuDataChangedType.NewDPBars Then
+        If nMessage = enuDataChangedType.NewBar Then
             IOTDataNotify_NotifyBars(oData, nPeriodicity, nCompression, 0)
         End If
     End Sub
@@ -668,7 +676,7 @@ Public Class CVTAlert
         ' When no more than the last bar is left and the periodicity is neither minute nor tick,
         ' only the last close is checked, with the current time used for the session test.
         If nCurrentIdx >= oDP.NumRec - 1 Then
-            If nPeriodicity <> ZenveLor.enuPeriodicity.Minute AndAlso nPeriodicity <> ZenveLor.enuPeriodicity.TickData Then
+            If nPeriodicity <> ZenveLor.enuPeriodicity.enuPeriodMinutes AndAlso nPeriodicity <> ZenveLor.enuPeriodicity.enuPeriodTicks Then
                 nCurrentIdx = oDP.NumRec - 1
                 CheckAlert(oDP.Close(nCurrentIdx), Now, goGlobals.Mode)
                 Exit Sub
@@ -691,9 +699,9 @@ Public Class CVTAlert
         If bTrade = False Then Return
         If moRTData Is Nothing Then Return
         ' The value checked is the NetChange field; a value of zero skips the tick.
-        fPrice = oRTData.GetRTFieldDouble(enuField.NetChange)
+        fPrice = oRTData.GetRTFieldDouble(enuField.enuFieldNet)
         If fPrice = 0 Then Return
-        dDate = moRTData.GetRTFieldDate(ZenveLor.enuField.TradeDate)
+        dDate = moRTData.GetRTFieldDate(ZenveLor.enuField.enuFieldTradeTime)
         ' Trade dates before 1990 are treated as unset. The last bar's date is used instead, or
         ' the current time when there are no bars.
         If dDate < #1/1/1990# Then
@@ -755,7 +763,7 @@ Public Class CVTAlert
 
                 ' The function name comes from GetFunctionName, so it matches the name that
                 ' SaveScripts saved under.
-                sPath = (VelnoMex.modAppUtils.AppPath + "\VBA") & CIDE.GetScriptDirectory(enumVBAScriptType.AlertScript, sScriptName)
+                sPath = (VelnoMex.modAppUtils.AppPath + "\VBA") & CIDE.GetScriptDirectory(enumVBAScriptType.enuAlertFunc, sScriptName)
                 oFunction = New VTVBA110.CVBAFuncBool(sPath + "\" + GetFunctionName(sScriptName))
 
             End If
@@ -780,21 +788,21 @@ Public Class CVTAlert
 
             Dim sResults As String
             ' Only Signal, Strategy and Indicator alerts have scripts to compile.
-            If mnRTField <> IAlertManager.enuAlertType.Signal AndAlso mnRTField <> IAlertManager.enuAlertType.Strategy AndAlso mnRTField <> IAlertManager.enuAlertType.Indicator Then Exit Sub
+            If mnRTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso mnRTField <> IAlertManager.enuAlertType.ALERT_NewSignal AndAlso mnRTField <> IAlertManager.enuAlertType.ALERT_Indicator Then Exit Sub
             ' Saved first so that the compiler sees the current script text.
             SaveScripts()
             ' ShortOnly skips the long script and LongOnly skips the short one; any other
             ' direction compiles both.
-            If mnSignalAlertDirection <> enuSignalAlertDirections.ShortOnly Then
-                If CIDE.GetInstance.Compile(enuVBACompileProject.AlertScript, ("AlertLong" & mnAlertID.ToString), False, False, False, False, Date.MinValue, sResults) = False Then
+            If mnSignalAlertDirection <> enuSignalAlertDirections.SigShort Then
+                If CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAlerts, ("AlertLong" & mnAlertID.ToString), False, False, False, False, Date.MinValue, sResults) = False Then
                     MsgBox(("Compile error: " + vbCrLf + sResults), MsgBoxStyle.Exclamation, ("AlertLong" & mnAlertID.ToString & ": Alert Compile Errors"))
                     ' The first failure shows its errors and stops, so a failing long script
                     ' leaves the short one uncompiled.
                     Exit Sub
                 End If
             End If
-            If mnSignalAlertDirection <> enuSignalAlertDirections.LongOnly Then
-                If CIDE.GetInstance.Compile(enuVBACompileProject.AlertScript, ("AlertShort" & mnAlertID.ToString), False, False, False, False, Date.MinValue, sResults) = False Then
+            If mnSignalAlertDirection <> enuSignalAlertDirections.SigLong Then
+                If CIDE.GetInstance.Compile(enuVBACompileProject.enuCompileAlerts, ("AlertShort" & mnAlertID.ToString), False, False, False, False, Date.MinValue, sResults) = False Then
                     MsgBox(("Compile error: " + vbCrLf + sResults), MsgBoxStyle.Exclamation, ("AlertShort" & mnAlertID.ToString & ": Alert Compile Errors"))
                     Exit Sub
                 End If
@@ -829,10 +837,10 @@ Public Class CVTAlert
             sAlertShortScriptName = ("AlertShort" & mnAlertID.ToString)
             ' Both scripts are deleted before saving, so a change of direction leaves no old
             ' script for the side that is no longer used.
-            CIDE.DeleteProjectScripts(enuVBACompileProject.AlertScript, sAlertLongScriptName)
-            CIDE.DeleteProjectScripts(enuVBACompileProject.AlertScript, sAlertShortScriptName)
-            If mnSignalAlertDirection <> enuSignalAlertDirections.ShortOnly Then SaveScript(GetFunctionName(sAlertLongScriptName), msLongIndicator, sAlertLongScriptName)
-            If mnSignalAlertDirection <> enuSignalAlertDirections.LongOnly Then SaveScript(GetFunctionName(sAlertShortScriptName), msShortIndicator, sAlertShortScriptName)
+            CIDE.DeleteProjectScripts(enuVBACompileProject.enuCompileAlerts, sAlertLongScriptName)
+            CIDE.DeleteProjectScripts(enuVBACompileProject.enuCompileAlerts, sAlertShortScriptName)
+            If mnSignalAlertDirection <> enuSignalAlertDirections.SigShort Then SaveScript(GetFunctionName(sAlertLongScriptName), msLongIndicator, sAlertLongScriptName)
+            If mnSignalAlertDirection <> enuSignalAlertDirections.SigLong Then SaveScript(GetFunctionName(sAlertShortScriptName), msShortIndicator, sAlertShortScriptName)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -855,7 +863,7 @@ Public Class CVTAlert
             If Not Directory.Exists(sScriptPath) Then
                 Directory.CreateDirectory(sScriptPath)
             End If
-            CIDE.SaveScript(enumVBAScriptType.AlertScript, sName, sFunction, sScript, True)
+            CIDE.SaveScript(enumVBAScriptType.enuAlertFunc, sName, sFunction, sScript, True)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -919,7 +927,7 @@ Public Class CVTAlert
     Private Sub CopyProperties(ByVal oAlertSource As ZenveLor.IAlert) Implements IAlert.CopyProperties
 
 
-        moRTData = moAlertManager.GetRTData(oAlertSource.Symbol, oAlertSource.Country, oAlertSource.Exchange, oAlertSource.SymbolType)
+        If moAlertManager IsNot Nothing Then moRTData = moAlertManager.GetRTData(oAlertSource.Symbol, oAlertSource.Country, oAlertSource.Exchange, oAlertSource.SymbolType)
         mnAlertID = oAlertSource.AlertID
         mnAlertType = oAlertSource.AlertType
         mnRTField = oAlertSource.RTField
@@ -942,7 +950,7 @@ Public Class CVTAlert
         mnSignalAlertDirection = oAlertSource.AlertSignalDirection
         mbAlwaysActive = oAlertSource.AlertAlwaysActive
         ' Derives the pattern flag by the same rule the RTField setter uses.
-        mbPattern = (mnRTField = IAlertManager.enuAlertType.Pattern_BearLong Or mnRTField = IAlertManager.enuAlertType.Pattern_BullLong)
+        mbPattern = (mnRTField = IAlertManager.enuAlertType.ALERT_NewPattern Or mnRTField = IAlertManager.enuAlertType.ALERT_NewPattern)
 
     End Sub
 
@@ -1023,7 +1031,7 @@ Public Class CVTAlert
     End Property
 
 
-    Public Property PlayTimes() As Integer
+    Public Property PlayTimes() As Integer Implements IAlert.PlayTimes
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -1037,7 +1045,7 @@ Public Class CVTAlert
         End Set
     End Property
 
-    Public Property Timeout() As Integer
+    Public Property Timeout() As Integer Implements IAlert.Timeout
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -1051,7 +1059,7 @@ Public Class CVTAlert
         End Set
     End Property
 
-    Public Property ShowChart() As Boolean
+    Public Property ShowChart() As Boolean Implements IAlert.ShowChart
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -1077,7 +1085,7 @@ Public Class CVTAlert
         Set(ByVal Value As IAlertManager.enuAlertType)
             mnRTField = Value
             ' Only these two pattern types set the pattern flag.
-            If mnRTField = IAlertManager.enuAlertType.Pattern_BearLong Or mnRTField = IAlertManager.enuAlertType.Pattern_BullLong Then
+            If mnRTField = IAlertManager.enuAlertType.ALERT_NewPattern Or mnRTField = IAlertManager.enuAlertType.ALERT_NewPattern Then
                 mbPattern = True
             Else
                 mbPattern = False
@@ -1118,9 +1126,9 @@ Public Class CVTAlert
 
             mnStatus = Value
             ' Hit sets Fired and Monitoring clears it; any other status leaves Fired unchanged.
-            If mnStatus = IAlertManager.enuAlertStatus.Hit Then
+            If mnStatus = IAlertManager.enuAlertStatus.Alert_Triggered Then
                 Fired = True
-            ElseIf mnStatus = IAlertManager.enuAlertStatus.Monitoring Then
+            ElseIf mnStatus = IAlertManager.enuAlertStatus.Alert_Active Then
                 Fired = False
             End If
 

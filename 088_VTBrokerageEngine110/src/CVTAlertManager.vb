@@ -178,8 +178,8 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
                     ' alert keeps its own values. A periodicity of none maps to presentTick with
                     ' compression 1.
                     If CPeriod.IsNonTimeBased(nPeriodicity) Then
-                        If nPeriodicity = enuPeriodicity.none Then
-                            nPeriodicity = enuPeriodicity.presentTick
+                        If nPeriodicity = enuPeriodicity.enuPeriodInvalid Then
+                            nPeriodicity = enuPeriodicity.enuPeriodTicks
                             nCompression = 1
                         Else
                             Dim oPeriod As CPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
@@ -187,7 +187,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
                             nCompression = oPeriod.BaseCompression
                         End If
                     End If
-                    Dim oPC As INSTradePeriodPC = goTradePeriodMgr.GetReference(oRS.Fields("Symbol").Value, oRS.Fields("Country").Value, oRS.Fields("Exchange").Value, nPeriodicity, nCompression, enuNSTimeZone.EasternTime, Nothing)
+                    Dim oPC As INSTradePeriodPC = goTradePeriodMgr.GetReference(oRS.Fields("Symbol").Value, oRS.Fields("Country").Value, oRS.Fields("Exchange").Value, nPeriodicity, nCompression, enuNSTimeZone.enuTZEastern, Nothing)
                     Dim dX1 As Date
                     Dim dX2 As Date
                     oPC.GetDateBounds(dX1, dX2)
@@ -348,7 +348,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             oAlert.Compile()
         Next
 
-        goIDE.UpdateDelegates(enuVBACompileProject.alerts)
+        goIDE.UpdateDelegates(enuVBACompileProject.enuCompileAlerts)
 
     End Sub
     ''' <summary>
@@ -378,10 +378,10 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         oAlert.AlertType = modDBUtils.ScreenForNull(oRS.Fields("AlertType").Value, 0)
         oAlert.WAVPath = modDBUtils.ScreenForNull(oRS.Fields("WAVPath").Value, "")
         oAlert.RTField = modDBUtils.ScreenForNull(oRS.Fields("RTField").Value, -1)
-        oAlert.Status = modDBUtils.ScreenForNull(oRS.Fields("Status").Value, IAlertManager.enuAlertStatus.enuInactive)
+        oAlert.Status = modDBUtils.ScreenForNull(oRS.Fields("Status").Value, IAlertManager.enuAlertStatus.Alert_Expired)
         oAlert.GTC = modDBUtils.ScreenForNull(oRS.Fields("GTC").Value, False)
         oAlert.AlertAlwaysActive = modDBUtils.ScreenForNull(oRS.Fields("AlwaysActive").Value, False)
-        oAlert.AlertSignalDirection = modDBUtils.ScreenForNull(oRS.Fields("SigDirection").Value, enuSignalAlertDirections.enuBoth)
+        oAlert.AlertSignalDirection = modDBUtils.ScreenForNull(oRS.Fields("SigDirection").Value, enuSignalAlertDirections.Both)
         oAlert.AlertSignalType = modDBUtils.ScreenForNull(oRS.Fields("SigType").Value, enuSignalTypes.Bias)
         ' Patterns are stored comma-joined, so "A,B" splits to {"A","B"}. An empty value splits to
         ' a single empty string, never to Nothing.
@@ -801,16 +801,16 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         Key = sSymbol + ";" + sCountry + ";" + sExchange + ";"
         Select Case nSymbolType
-            Case enuSymbolType.Commodity : Key = Key + "Commodity"
-            Case enuSymbolType.Fund : Key = Key + "Fund"
-            Case enuSymbolType.Future : Key = Key + "Future"
-            Case enuSymbolType.FutureSpread : Key = Key + "FutureSpread"
-            Case enuSymbolType.Group : Key = Key + "Group"
-            Case enuSymbolType.Index : Key = Key + "Index"
-            Case enuSymbolType.Invalid : Key = Key + "Invalid"
-            Case enuSymbolType.Stock : Key = Key + "Stock"
-            Case enuSymbolType.StockSpread : Key = Key + "StockSpread"
-            Case enuSymbolType.Composite : Key = Key + "Composite"
+            Case enuSymbolType.enuSymbolTypeCommodity : Key = Key + "Commodity"
+            Case enuSymbolType.enuSymbolTypeFund : Key = Key + "Fund"
+            Case enuSymbolType.enuSymbolTypeFuture : Key = Key + "Future"
+            Case enuSymbolType.enuSymbolTypeFutureSpread : Key = Key + "FutureSpread"
+            Case enuSymbolType.enuSymbolTypeGroup : Key = Key + "Group"
+            Case enuSymbolType.enuSymbolTypeIndex : Key = Key + "Index"
+            Case enuSymbolType.enuSymbolTypeInvalid : Key = Key + "Invalid"
+            Case enuSymbolType.enuSymbolTypeStock : Key = Key + "Stock"
+            Case enuSymbolType.enuSymbolTypeStockSpread : Key = Key + "StockSpread"
+            Case enuSymbolType.enuSymbolTypeComposite : Key = Key + "Composite"
             Case Else : Key = Key + Format(nSymbolType, "")
         End Select
 
@@ -899,7 +899,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         oAlert.Mode = goGlobals.Mode
         ' A composite symbol opened outside a chart goes into the dialog's second, group argument;
         ' every other symbol goes into the first.
-        If oSymbol.SymbolType <> enuSymbolType.Composite OrElse bChart Then
+        If oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeComposite OrElse bChart Then
             oDialog.Initialize(sSymbol, "", nBottomLayers, nPriceLayers, moOTUtility)
         Else
             oDialog.Initialize("", sSymbol, nBottomLayers, nPriceLayers, moOTUtility)
@@ -970,7 +970,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
     ''' Returns the existing data object, or Nothing with bExits False. Unlike NotifyVote it never
     ''' asks the data manager to create one.
     ''' </summary>
-    Public Function GetRTData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef bExits As Boolean) As IOTRTData
+    Public Function GetRTData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, Optional ByRef bExits As Boolean = False) As IOTRTData
 
         Const sPROC As String = "CAlertManager.GetRTData"
         Dim sCallStack As String = String.Empty
@@ -1016,7 +1016,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             oD = Nothing
 
             ' Signal alerts are checked only in Simulate or Live mode.
-            If moOTUtility.Mode <> enuMode.Simulate And moOTUtility.Mode <> enuMode.Live Then
+            If moOTUtility.Mode <> enuMode.SIMULATION_MODE And moOTUtility.Mode <> enuMode.REAL_MODE Then
                 Exit Sub
             End If
 
@@ -1036,8 +1036,8 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             ' Makes a second pass with periodicity none, compression 0, NoSignal and no strategy.
             ' CheckAlert requires the alert's period to equal the one passed in, so this pass lets
             ' alerts stored with that period be checked as well.
-            If nPeriodicity >= enuPeriodicity.min Then
-                ProcessAlerts(oD, False, enuPeriodicity.none, 0, enuSignals.NoSignal, "", tSymbolInfo)
+            If nPeriodicity >= enuPeriodicity.enuPeriodMinutes Then
+                ProcessAlerts(oD, False, enuPeriodicity.enuPeriodInvalid, 0, enuSignals.enuSignalsNone, "", tSymbolInfo)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
@@ -1074,7 +1074,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         ' Stops when there is no data, when pattern power is None, or when there are no alerts.
         If oData Is Nothing Then Exit Sub
-        If moUserInterface.PatternPower = enuPatternPower.None Then Exit Sub
+        If moUserInterface.PatternPower = enuPatternPower.enuPatternPowerOff Then Exit Sub
         If mcolAlerts.Count() = 0 Then Exit Sub ' No point in doing anything if there are no alerts
 
         Dim oAlert As CVTAlert
@@ -1093,7 +1093,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             oAlert = mcolAlerts.Item(nAlert)
 
             'Check if the alert is active and the alert symbol matches.
-            If oAlert.Status = IAlertManager.enuAlertStatus.enuActive AndAlso Not oAlert.Trendline Then 'The trendline alerts were using the System.Symbol to hold the trendline ID, it was not showing. 
+            If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active AndAlso Not oAlert.Trendline Then 'The trendline alerts were using the System.Symbol to hold the trendline ID, it was not showing. 
 
                 If oAlert.RTField = -3 _
                         OrElse oAlert.RTField = -4 _
@@ -1109,10 +1109,10 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
                             oTypePatternInfo = CAlertUtil.GetPattern(atPatternInfo, bPriceAbove)
 
                             'Screen for direction of the signal.
-                            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.enuBoth Then
+                            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.Both Then
                                 ' For enuLong only the three bullish directions pass, and for
                                 ' enuShort only the three bearish ones. enuBoth skips this screen.
-                                If CBool(IIf(oAlert.AlertSignalDirection = enuSignalAlertDirections.enuLong, ((oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ReversalBullish) OrElse (oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ContinuationBullish) OrElse (oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.NeutralBullish)), ((oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ReversalBearish) OrElse (oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ContinuationBearish) OrElse (oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.NeutralBearish)))) = False Then
+                                If CBool(IIf(oAlert.AlertSignalDirection = enuSignalAlertDirections.SigLong, ((oTypePatternInfo.nDirection = enuPatternDirection.enuLongCurrent) OrElse (oTypePatternInfo.nDirection = enuPatternDirection.enuLongRecent) OrElse (oTypePatternInfo.nDirection = enuPatternDirection.enuLongDistant)), ((oTypePatternInfo.nDirection = enuPatternDirection.enuShortCurrent) OrElse (oTypePatternInfo.nDirection = enuPatternDirection.enuShortRecent) OrElse (oTypePatternInfo.nDirection = enuPatternDirection.enuShortDistant)))) = False Then
                                     Continue For
                                 End If
                             End If
@@ -1130,8 +1130,8 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
                                 End If
                                 ' Bullish patterns set PriceAbove True, and every other direction
                                 ' sets it False.
-                                oAlert.PriceAbove = (oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ReversalBullish OrElse oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.ContinuationBullish OrElse oTypePatternInfo.nDirection = modPatternV2.enuPatternDirection.NeutralBullish)
-                                CheckAlert(oAlert, oData, False, nPeriod, nCompression, enuSignals.NoSignal, tSymbolInfo, True, oTypePatternInfo.sShortName)
+                                oAlert.PriceAbove = (oTypePatternInfo.nDirection = enuPatternDirection.enuLongCurrent OrElse oTypePatternInfo.nDirection = enuPatternDirection.enuLongRecent OrElse oTypePatternInfo.nDirection = enuPatternDirection.enuLongDistant)
+                                CheckAlert(oAlert, oData, False, nPeriod, nCompression, enuSignals.enuSignalsNone, tSymbolInfo, True, oTypePatternInfo.sShortName)
                             End If
                         End If
                     End If
@@ -1163,11 +1163,11 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             ' CheckNewSignal may trim sStrategy in place and takes it by reference, so later
             ' alerts in this loop compare against the trimmed name.
             bNewSignal = CheckNewSignal(oAlert, nSignal, sStrategy, bPriceAbove)
-            bIndicator = (oAlert.RTField = IAlertManager.enuAlertType.IndicatorLong OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorShort OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorReverseSignal)
+            bIndicator = (oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorAnySymbol OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup)
 
 
             If bNewSignal OrElse bIndicator Then
-                If oAlert.Status = IAlertManager.enuAlertStatus.enuActive AndAlso Not oAlert.Trendline Then 'The trendline alerts were using the System.Symbol to hold the trendline ID, it was not showing. 
+                If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active AndAlso Not oAlert.Trendline Then 'The trendline alerts were using the System.Symbol to hold the trendline ID, it was not showing. 
                     oAlert.PriceAbove = bPriceAbove
                     CheckAlert(oAlert, oData, bNewSignal, nSignalPeriodicity, nSignalCompression, nSignal, tSymbolInfo, False, "")
                 End If
@@ -1197,11 +1197,11 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
 
         ' Any direction other than these three returns False.
-        If oAlert.AlertSignalDirection = enuSignalAlertDirections.enuBoth Then
+        If oAlert.AlertSignalDirection = enuSignalAlertDirections.Both Then
             Return CheckNewSignal(oAlert, nSignal, True, True, bPriceAbove)
-        ElseIf oAlert.AlertSignalDirection = enuSignalAlertDirections.enuLong Then
+        ElseIf oAlert.AlertSignalDirection = enuSignalAlertDirections.SigLong Then
             Return CheckNewSignal(oAlert, nSignal, True, False, bPriceAbove)
-        ElseIf oAlert.AlertSignalDirection = enuSignalAlertDirections.enuShort Then
+        ElseIf oAlert.AlertSignalDirection = enuSignalAlertDirections.SigShort Then
             Return CheckNewSignal(oAlert, nSignal, False, True, bPriceAbove)
         End If
 
@@ -1215,13 +1215,13 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
     Private Function CheckNewSignal(ByVal oAlert As CVTAlert, ByVal nSignal As enuSignals, ByVal bLong As Boolean, ByVal bShort As Boolean, ByRef bPriceAbove As Boolean) As Boolean
 
         If (oAlert.AlertSignalType And enuSignalTypes.Bias) = enuSignalTypes.Bias Then
-            If nSignal = enuSignals.BiasLong Then
+            If nSignal = enuSignals.enuSignalsPendingLong Then
                 If bLong Then
                     bPriceAbove = True
                     Return True
                 End If
             End If
-            If nSignal = enuSignals.BiasShort Then
+            If nSignal = enuSignals.enuSignalsPendingShort Then
                 If bShort Then
                     bPriceAbove = False
                     Return True
@@ -1230,13 +1230,13 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         End If
 
         If (oAlert.AlertSignalType And enuSignalTypes.Flip) = enuSignalTypes.Flip Then
-            If nSignal = enuSignals.Long Then
+            If nSignal = enuSignals.enuSignalsLong Then
                 If bLong Then
                     bPriceAbove = True
                     Return True
                 End If
             End If
-            If nSignal = enuSignals.Short Then
+            If nSignal = enuSignals.enuSignalsShort Then
                 If bShort Then
                     bPriceAbove = False
                     Return True
@@ -1246,13 +1246,13 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         ' The TrendLong bit covers both TrendLong and TrendShort signals.
         If (oAlert.AlertSignalType And enuSignalTypes.TrendLong) = enuSignalTypes.TrendLong Then
-            If nSignal = enuSignals.TrendLong Then
+            If nSignal = enuSignals.enuSignalsTradingLong Then
                 If bLong Then
                     bPriceAbove = True
                     Return True
                 End If
             End If
-            If nSignal = enuSignals.TrendShort Then
+            If nSignal = enuSignals.enuSignalsTradingShort Then
                 If bShort Then
                     bPriceAbove = False
                     Return True
@@ -1261,13 +1261,13 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         End If
 
         If (oAlert.AlertSignalType And enuSignalTypes.Enter) = enuSignalTypes.Enter Then
-            If nSignal = enuSignals.Enter Then
+            If nSignal = enuSignals.enuSignalsReinforcingLong Then
                 Return True
             End If
         End If
 
         If (oAlert.AlertSignalType And enuSignalTypes.ExitLong) = enuSignalTypes.ExitLong Then
-            If nSignal = enuSignals.ExitLong Then
+            If nSignal = enuSignals.enuSignalsExit Then
                 Return True
             End If
         End If
@@ -1282,9 +1282,9 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         Dim bElapsed As Boolean, bGo As Boolean, bTriggered As Boolean, sIndicator As String
 
         If oAlert Is Nothing Then Exit Sub
-        Dim bSignalAlert As Boolean = (oAlert.RTField = IAlertManager.enuAlertType.AnySymbolSignal OrElse oAlert.RTField = IAlertManager.enuAlertType.BiasChange OrElse oAlert.RTField = IAlertManager.enuAlertType.GroupAlignment)
+        Dim bSignalAlert As Boolean = (oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalAnySymbol OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalByGroup OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalByGroup)
 
-        If oAlert.RTField = IAlertManager.enuAlertType.AnySymbolSignal OrElse oAlert.RTField = IAlertManager.enuAlertType.NewPattern OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorLong Then
+        If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalAnySymbol OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPatternAnySymbol OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorAnySymbol Then
             ' These types must match the notified symbol, ignoring case, unless the alert symbol
             ' is exactly CAlertUtil.AllSymbols.
             If StrComp(oAlert.Symbol, tSymbolInfo.sSymbol, vbTextCompare) <> 0 AndAlso StrComp(oAlert.Symbol, CAlertUtil.AllSymbols, vbBinaryCompare) <> 0 Then
@@ -1293,21 +1293,21 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         End If
 
         ' These types never fire for composite data.
-        If oData.SymbolType = enuSymbolType.Composite Then
+        If oData.SymbolType = enuSymbolType.enuSymbolTypeComposite Then
             Select Case oAlert.RTField
-                Case IAlertManager.enuAlertType.BiasChange, _
-                     IAlertManager.enuAlertType.GroupAlignment, _
-                     IAlertManager.enuAlertType.NewBullishPattern, _
-                     IAlertManager.enuAlertType.NewBearishPattern, _
-                     IAlertManager.enuAlertType.IndicatorShort, _
-                     IAlertManager.enuAlertType.IndicatorReverseSignal
+                Case IAlertManager.enuAlertType.ALERT_NewSignalByGroup, _
+                     IAlertManager.enuAlertType.ALERT_NewSignalByGroup, _
+                     IAlertManager.enuAlertType.ALERT_NewPatternByGroup, _
+                     IAlertManager.enuAlertType.ALERT_NewPatternByGroup, _
+                     IAlertManager.enuAlertType.ALERT_IndicatorByGroup, _
+                     IAlertManager.enuAlertType.ALERT_IndicatorByGroup
                     Exit Sub
             End Select
         End If
 
         ' If the alert is using group alignment and the oAlert.Symbol
         ' doesn't belong to the oData.Group group, get out.
-        If oAlert.RTField = IAlertManager.enuAlertType.GroupAlignment Then
+        If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalByGroup Then
             If StrComp(oAlert.Symbol, oData.Group, vbTextCompare) <> 0 Then
                 Exit Sub
             End If
@@ -1317,25 +1317,25 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         ' was created. The integer part of an OADate is the day, so an alert created yesterday at
         ' 3 PM has a day count one below today's. Expiry is tested before firing, so an elapsed
         ' alert does not fire.
-        bElapsed = (Not oAlert.GTC And CLng(Fix(oAlert.DateCreated.ToOADate())) < CLng(Fix(Now.ToOADate))) And oAlert.Status = IAlertManager.enuAlertStatus.enuActive
+        bElapsed = (Not oAlert.GTC And CLng(Fix(oAlert.DateCreated.ToOADate())) < CLng(Fix(Now.ToOADate))) And oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active
         bGo = ((bSignalAlert And bNewSignal) OrElse bNewPattern)
 
         ' Indicator alerts are tested only when nothing else has set bGo. The long side is tried
         ' unless the direction is enuShort, then the short side unless it is enuLong. Each side
         ' sets PriceAbove whether or not it triggers.
-        If Not bGo AndAlso (oAlert.RTField = IAlertManager.enuAlertType.IndicatorLong Or _
-                oAlert.RTField = IAlertManager.enuAlertType.IndicatorShort Or _
-                oAlert.RTField = IAlertManager.enuAlertType.IndicatorReverseSignal) Then
+        If Not bGo AndAlso (oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorAnySymbol Or _
+                oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup Or _
+                oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup) Then
 
-            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.enuShort Then
+            If oAlert.AlertSignalDirection <> enuSignalAlertDirections.SigShort Then
 
-                bTriggered = oAlert.IndicatorTriggered(True, oData.get_DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
+                bTriggered = oAlert.IndicatorTriggered(True, oData.DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
                 bGo = bTriggered
                 sIndicator = oAlert.LongIndicator
                 oAlert.PriceAbove = True
             End If
-            If Not (bGo) AndAlso oAlert.AlertSignalDirection <> enuSignalAlertDirections.enuLong Then
-                bTriggered = oAlert.IndicatorTriggered(False, oData.get_DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
+            If Not (bGo) AndAlso oAlert.AlertSignalDirection <> enuSignalAlertDirections.SigLong Then
+                bTriggered = oAlert.IndicatorTriggered(False, oData.DP(oAlert.Periodicity, oAlert.Compression), moOTUtility.IndicatorLib())
                 bGo = bTriggered
                 sIndicator = oAlert.ShortIndicator
                 oAlert.PriceAbove = False
@@ -1350,7 +1350,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         ' Check if this is a one-time expiration alert
         If bElapsed Then
-            oAlert.Status = IAlertManager.enuAlertStatus.enuInactive
+            oAlert.Status = IAlertManager.enuAlertStatus.Alert_Expired
         ElseIf bGo Then
 
             ' Fire the alert
@@ -1368,21 +1368,21 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             If oAlert.ShowChart Then
                 moOTUtility.ReplaceChart(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType, oAlert.Periodicity, oAlert.Compression, False)
             End If
-            If oAlert.AlertType \ 2 Mod 2 = 1 And moOTUtility.Mode <> enuMode.NotSet Then
+            If oAlert.AlertType \ 2 Mod 2 = 1 And moOTUtility.Mode <> enuMode.STARTUP_MODE Then
                 CAlertManager.ShowAlert(oAlert, bNewSignal, nAlertPeriodicity, nAlertCompression, nSignal, 0, tSymbolInfo.sSymbol, bNewPattern, sPatternName, bTriggered, sIndicator)
             End If
             ' These types keep the original alert active and record each hit as a closed clone
             ' with a new ID and the notified symbol. The three any-symbol types do the same only
             ' when AlertAlwaysActive is set.
-            If oAlert.RTField = IAlertManager.enuAlertType.BiasChange _
-            OrElse oAlert.RTField = IAlertManager.enuAlertType.NewBullishPattern _
-            OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorShort _
-            OrElse oAlert.RTField = IAlertManager.enuAlertType.GroupAlignment _
-            OrElse oAlert.RTField = IAlertManager.enuAlertType.NewBearishPattern _
-            OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorReverseSignal _
-            OrElse ((oAlert.RTField = IAlertManager.enuAlertType.AnySymbolSignal _
-                OrElse oAlert.RTField = IAlertManager.enuAlertType.NewPattern _
-                OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorLong) _
+            If oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalByGroup _
+            OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPatternByGroup _
+            OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup _
+            OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalByGroup _
+            OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPatternByGroup _
+            OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorByGroup _
+            OrElse ((oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalAnySymbol _
+                OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPatternAnySymbol _
+                OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorAnySymbol) _
                 AndAlso oAlert.AlertAlwaysActive) Then
 
                 Dim oNewAlert As CVTAlert
@@ -1402,18 +1402,18 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
                 oNewAlert.Fired = True
                 oNewAlert.DateHit = Now
-                oNewAlert.Status = IAlertManager.enuAlertStatus.enuClosed
+                oNewAlert.Status = IAlertManager.enuAlertStatus.Alert_Triggered
                 ' The clone goes into the in-memory collection only; this method does not call
                 ' SaveAlert for it.
                 mcolAlerts.Add(oNewAlert.AlertID, oNewAlert)
 
-            ElseIf oAlert.RTField = IAlertManager.enuAlertType.AnySymbolSignal _
-                    OrElse oAlert.RTField = IAlertManager.enuAlertType.NewPattern _
-                    OrElse oAlert.RTField = IAlertManager.enuAlertType.IndicatorLong Then
+            ElseIf oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewSignalAnySymbol _
+                    OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_NewPatternAnySymbol _
+                    OrElse oAlert.RTField = IAlertManager.enuAlertType.ALERT_IndicatorAnySymbol Then
 
                 ' Without AlertAlwaysActive these types fire once and close the alert itself.
                 oAlert.Fired = True
-                oAlert.Status = IAlertManager.enuAlertStatus.enuClosed
+                oAlert.Status = IAlertManager.enuAlertStatus.Alert_Triggered
                 oAlert.DateHit = Now
 
             End If

@@ -227,10 +227,10 @@ Partial Friend Class ctlAlerts
       If StrComp(sField, "Direction", CompareMethod.Text) = 0 Then
         bDirectionBelow = CBool(dvDataView.Item(e.Row)(sField))
         nAlertType = CInt(dvDataView.Item(e.Row).Item("Item"))
-        If nAlertType <> IAlertManager.enuAlertType.alertChangeTime And _
-          nAlertType <> IAlertManager.enuAlertType.alertVelocity AndAlso _
-          nAlertType <> IAlertManager.enuAlertType.alertAllRTTriggers AndAlso _
-          nAlertType <> IAlertManager.enuAlertType.alertTradeValue Then
+        If nAlertType <> IAlertManager.enuAlertType.ALERT_NewSignal And _
+          nAlertType <> IAlertManager.enuAlertType.ALERT_NewPattern AndAlso _
+          nAlertType <> IAlertManager.enuAlertType.ALERT_Indicator AndAlso _
+          nAlertType <> IAlertManager.enuAlertType.ALERT_NewSignalAnySymbol Then
           If bDirectionBelow Then
             e.Value = TL(DIRECTION_BELOW)
           Else
@@ -556,10 +556,10 @@ Partial Friend Class ctlAlerts
     CGrid.LoadGrid(oINI, tdbTrigAlerts, aryTrigCol)
 
     'sorting should be done on the datview/datatable
-    moGridActiveAlerts = New CGrid(tdbActiveAlerts, CGrid.enuMultiSelect.meSimple, True)
+    moGridActiveAlerts = New CGrid(tdbActiveAlerts, CGrid.enuMultiSelect.enuMultiSelectSimple, True)
     ' The triggered grid allows extended multi-selection, which is why its delete handles several
     ' rows. The pending grid's edit and delete use only the first selected row.
-    moGridTrigAlerts = New CGrid(tdbTrigAlerts, CGrid.enuMultiSelect.meExtended, True)
+    moGridTrigAlerts = New CGrid(tdbTrigAlerts, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
 
     moGridActiveAlerts.PageOneRow = True
     moGridTrigAlerts.PageOneRow = True
@@ -630,7 +630,7 @@ Partial Friend Class ctlAlerts
     RemoveAlert(oAlert.AlertID)
 
     'determine if we have to add the datarow to the active or triggered alerts
-    If oAlert.Status = IAlertManager.enuAlertStatus.alertArmed Then
+    If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active Then
       oDR = mdtActiveAlerts.NewRow
     Else
       oDR = mdtTrigAlerts.NewRow
@@ -648,7 +648,7 @@ Partial Friend Class ctlAlerts
     oDR("Trigger") = oAlert.Limit
     oDR("Value") = oAlert.RTValueHit
 
-    If oAlert.Status = IAlertManager.enuAlertStatus.alertArmed Then
+    If oAlert.Status = IAlertManager.enuAlertStatus.Alert_Active Then
       mdtActiveAlerts.Rows.Add(oDR)
     Else
       ' Time exists only in the triggered table. Setting it on a pending row would throw, so it is

@@ -259,7 +259,7 @@ Public Class ctlCmbPC
 
                 ' With no selection the result is NO_PERIODICITY, not an exception.
                 If oPeriod Is Nothing Then
-                    Periodicity = enuPeriodicity.NO_PERIODICITY
+                    Periodicity = enuPeriodicity.enuPeriodInvalid
                     Exit Property
                 End If
 
@@ -494,8 +494,8 @@ Public Class ctlCmbPC
 
             ' Nothing is raised unless the text gives a real periodicity and a positive
             ' compression.
-            If oPeriod.Periodicity = enuPeriodicity.NO_PERIODICITY Then Exit Sub
-            If oPeriod.Periodicity = enuPeriodicity.NO_VALUE_SET Then Exit Sub
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then Exit Sub
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then Exit Sub
             If oPeriod.Compression <= 0 Then Exit Sub
 
             RaiseEvent Click(Me, New ClickEventArgs(oPeriod.Periodicity, oPeriod.Compression))
@@ -524,8 +524,8 @@ Public Class ctlCmbPC
 
             ' Nothing is raised unless the text gives a real periodicity and a positive
             ' compression; empty or unknown text stops here.
-            If oPeriod.Periodicity = enuPeriodicity.NO_PERIODICITY Then Exit Sub
-            If oPeriod.Periodicity = enuPeriodicity.NO_VALUE_SET Then Exit Sub
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then Exit Sub
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then Exit Sub
             If oPeriod.Compression <= 0 Then Exit Sub
 
             RaiseEvent SelectedIndexChanged(Me, New ClickEventArgs(oPeriod.Periodicity, oPeriod.Compression))
@@ -604,7 +604,7 @@ Public Class ctlCmbPC
 
                 oPeriod.SetPCFromFuzzyDescription(Me.Text)
 
-                If oPeriod.Periodicity = enuPeriodicity.NO_PERIODICITY Then Exit Sub
+                If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then Exit Sub
                 ' Only a negative compression is refused here, so zero gets through.
                 If oPeriod.Compression < 0 Then Exit Sub
 

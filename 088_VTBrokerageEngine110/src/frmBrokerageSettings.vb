@@ -508,7 +508,7 @@ Friend Class frmBrokerageSettings
         VelnoMex.CGrid.LoadGrid(oIni, Me.tdbBrokers, nSizes)
         oIni.Dispose()
 
-        Me.moGridBrokers = New VelnoMex.CGrid(Me.tdbBrokers, VelnoMex.CGrid.enuMultiSelect.enuMultiSelect_SIMPLE, False)
+        Me.moGridBrokers = New VelnoMex.CGrid(Me.tdbBrokers, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, False)
         tdbBrokers.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
         tdbBrokers.AllowColSelect = False
 

@@ -9,9 +9,22 @@ Public Class frmSignBrokerAgreement
         btnClose.Visible = True
         btnSignLater.Visible = False
 
-        VelnoMex.CUtility.NavigateWebURL(BrokerageAgreementURL, String.Empty)
+        NavigateWebURL(BrokerageAgreementURL)
         moStartCheck.Start()
         tmrCheckAgreement.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' Opens the agreement page in the user's browser; a missing address or browser is logged and
+    ''' the dialog goes on checking.
+    ''' </summary>
+    Private Sub NavigateWebURL(ByVal sURL As String)
+        If String.IsNullOrEmpty(sURL) Then Exit Sub
+        Try
+            Process.Start(New ProcessStartInfo(sURL) With {.UseShellExecute = True})
+        Catch ex As Exception
+            LogError(ex)
+        End Try
     End Sub
 
     Private mbCheckedKey As Boolean

@@ -23,6 +23,23 @@ Module modBrokerageEngine
 
     Friend goStrategyRunnerAPI As StrategyRunner.StrategyRunnerAPI
 
+    ''' <summary>
+    ''' The licence object of this library (its Authorized* answers decide which live brokers exist);
+    ''' CBrokerManager.Initialize creates and initializes it when it is not there yet.
+    ''' </summary>
+    Friend goSecurity As VTIndi110.CSecurity
+
+    ' Where CBrokerManager notes in the Brokerage database's INI when the portfolio was last updated.
+    Friend Const INI_SECTION_LOG As String = "Log"
+    Friend Const INI_ITEM_PORTFOLIO_UPDATED As String = "PortfolioUpdated"
+
+    ' The portfolio and program database of the 5.x client (under the program folder), imported
+    ' once into the Paper broker and the alerts when the portfolio file is still there.
+    Friend Const OLD_PORTFOLIO_PATH As String = "\Portfolio.mdb"
+    Friend Const OLD_OTDB_PATH As String = "\OT.mdb"
+
+    Friend Const THREAD_NAME_SOUND As String = "Contoso : Alert Sound Thread"
+
 #Region "Data Collect"
     ''' <summary>
     ''' The mask is 16 Or 1 Or 2 Or 4 Or 8 = 31, so And with it keeps only alert bits. Constants may

@@ -25,21 +25,21 @@ Partial Friend Module modDBUpdates
     Dim sStopSCTName As String
     Dim colSDKCollection As SortedList
 
-    colSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    colSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = oReader.ReadInt16
     oTradeCondition.VirtualType = oReader.ReadInt16
     oReader.ReadBoolean() 'no longer used
 
     ' Order details come before any stop data, so this read must stay ahead of the stop block.
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrderActivation Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary2007PR3I(oReader, oTradeCondition.Orders.Item(0))
     End If
 
     ' The stop block is stored only for stop satisfactions and for non-virtual stop activations.
     ' Virtual stop activations have no stop data to skip.
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopSatisfaction Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation AndAlso oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.NotVirtual) Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth AndAlso oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
       ' The stop name has a one-byte length prefix, so it holds at most 255 characters. It differs
       ' from the length prefix ReadString uses for VBARule.
       iStringLen = oReader.ReadByte
@@ -70,10 +70,10 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Stop = Nothing
         ' A stop activation keeps its order as a plain order activation. A stop satisfaction
         ' becomes None, which TradeStepToBinary2007PR3K leaves out when it writes.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation Then
-          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrderActivation
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
         Else
-          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
         End If
 
         ' These reads must mirror the compiled branch above field for field, so the fields after
@@ -369,7 +369,7 @@ Partial Friend Module modDBUpdates
     oWriter.Write(oTradeStep.Conditions.Count)
 
     For Each oCondition In oTradeStep.Conditions
-      If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+      If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
         TradeConditionToBinary2007PR3K(oCondition, oWriter)
       End If
     Next
@@ -388,18 +388,18 @@ Partial Friend Module modDBUpdates
     Dim sStopSCTName As String
     Dim colSDKCollection As SortedList
 
-    colSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    colSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = oReader.ReadInt16
     oTradeCondition.VirtualType = oReader.ReadInt16
     oReader.ReadBoolean() 'no longer used
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrderActivation Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary2007PR3K(oReader, oTradeCondition.Orders.Item(0))
     End If
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopSatisfaction Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation AndAlso oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.NotVirtual) Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth AndAlso oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
       iStringLen = oReader.ReadByte
       sStopSCTName = oReader.ReadChars(iStringLen)
       nStopParamCount = oReader.ReadInt32
@@ -425,10 +425,10 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Stop.Unit = oReader.ReadInt16
       Else
         oTradeCondition.Stop = Nothing
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopActivation Then
-          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrderActivation
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
         Else
-          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+          oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
         End If
 
         For lIndex = 0 To nStopParamCount - 1

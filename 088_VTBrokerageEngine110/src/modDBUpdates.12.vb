@@ -13,7 +13,6 @@ Imports SyvaNo.CBinaryUtils
 Imports VelnoMex
 Imports VelnoMex.CDBUtils
 
-Imports DAO = dao
 
 Partial Module modDBUpdates
 
@@ -46,7 +45,7 @@ Partial Module modDBUpdates
             For Each oCondition In .Conditions
                 ' Inactive conditions are not serialised, including those made inactive because
                 ' their stop was dropped.
-                If oCondition.ConditionType <> ITradeCondition.enuConditionType.CND_INACTIVE Then
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary2010PR3G(oCondition, oWriter)
                 End If
             Next
@@ -68,7 +67,7 @@ Partial Module modDBUpdates
 
         ' The stop library is keyed by stop name. A stored stop is rebuilt only if its name is
         ' found here.
-        oSDKColl = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.SDK_STOPS)
+        oSDKColl = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         With oTradeCondition
             ' The condition type read here decides which of the blocks below are present in the
             ' stream. Every read must stay in the order the data was written.
@@ -78,17 +77,17 @@ Partial Module modDBUpdates
 
             ' Order details come before any stop data. They are read only for order-only and
             ' stop-and-order conditions.
-            If .ConditionType = ITradeCondition.enuConditionType.CND_ORDER_ONLY Or
-               .ConditionType = ITradeCondition.enuConditionType.CND_STOP_AND_ORDER Then
+            If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or
+               .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                 .Orders.Add(New CTradePlanOrder)
                 OrderDetailsFromBinary2010PR3G(oReader, .Orders(0))
             End If
 
             ' Stop bytes are consumed only for non-virtual stop conditions. A virtual condition
             ' goes straight to the common trailer.
-            If (.ConditionType = ITradeCondition.enuConditionType.CND_STOP_ONLY Or
-               .ConditionType = ITradeCondition.enuConditionType.CND_STOP_AND_ORDER) AndAlso
-                .VirtualType = ITradeCondition.enuVirtualType.NOT_VIRTUAL Then
+            If (.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or
+               .ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso
+                .VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                 'create and initialize a stop from the binary data
                 nLength = oReader.ReadByte
                 ' The name is stored as a one-byte character count followed by the characters, so
@@ -129,10 +128,10 @@ Partial Module modDBUpdates
                     ' Dropping the stop downgrades the condition. Stop-and-order keeps its order
                     ' and becomes order-only, while stop-only becomes inactive and is not written
                     ' back out by the step writers.
-                    If .ConditionType = ITradeCondition.enuConditionType.CND_STOP_AND_ORDER Then
-                        .ConditionType = ITradeCondition.enuConditionType.CND_ORDER_ONLY
+                    If .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        .ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        .ConditionType = ITradeCondition.enuConditionType.CND_INACTIVE
+                        .ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
                     'read all of the remaining information for the stop and ignore the data
                     For nParameter = 0 To nParamCount - 1
@@ -713,7 +712,7 @@ Partial Module modDBUpdates
             'we don't write out inactive conditions if there are no active conditions
             oWriter.Write(.Conditions.Count)
             For Each oCondition As ITradeCondition In .Conditions
-                If oCondition.ConditionType <> ITradeCondition.enuConditionType.CND_INACTIVE Then
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary2010PR3H(oCondition, oWriter)
                 End If
             Next

@@ -25,7 +25,7 @@ Partial Module modDBUpdates
         Dim sParamStop As String
         Dim colDefaultStops As SortedList
 
-        colDefaultStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.modDefaultStops)
+        colDefaultStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         With oTradeCondition
 
@@ -34,7 +34,7 @@ Partial Module modDBUpdates
             ' The old expiration type is read only to move past its four bytes.
             oReader.ReadInt32()             ' was ExpirationType
 
-            If .ConditionType = ITradeCondition.enuConditionType.Order Or .ConditionType = ITradeCondition.enuConditionType.StopOrOrder Then
+            If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                 ' In this layout an order condition holds exactly one order, preceded by a size
                 ' value that is skipped. Orders(0) below is that order, so the list must be empty
                 ' on entry.
@@ -43,7 +43,7 @@ Partial Module modDBUpdates
                 OrderDetailsFromBinary2010PR3H(oReader, .Orders(0))
             End If
 
-            If (.ConditionType = ITradeCondition.enuConditionType.Stop Or .ConditionType = ITradeCondition.enuConditionType.StopOrOrder) AndAlso .VirtualType = ITradeCondition.enuVirtualType.Standard Then
+            If (.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or .ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso .VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
                 ' The stop name has a one-byte length prefix followed by raw characters, not the
                 ' length-prefixed form of ReadString, so names are at most 255 characters.
@@ -81,10 +81,10 @@ Partial Module modDBUpdates
                     ' becomes Order, and Stop becomes None. The parameters and trailing settings
                     ' are still read so the reader stays aligned.
                     .Stop = Nothing
-                    If .ConditionType = ITradeCondition.enuConditionType.StopOrOrder Then
-                        .ConditionType = ITradeCondition.enuConditionType.Order
+                    If .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        .ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        .ConditionType = ITradeCondition.enuConditionType.None
+                        .ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For nParamIndex = 0 To nParameterCount - 1
@@ -355,14 +355,14 @@ Partial Module modDBUpdates
             oWriter.Write(.CompletedDate.ToOADate)
 
             For Each oCondition As ITradeCondition In .Conditions
-                If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     nConditionCount += 1
                 End If
             Next
             oWriter.Write(nConditionCount)
 
             For Each oCondition As ITradeCondition In .Conditions
-                If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary2010PR3I(oCondition, oWriter)
                 End If
             Next
@@ -388,7 +388,7 @@ Partial Module modDBUpdates
         Dim sParamStop As String
         Dim colDefaultStops As SortedList
 
-        colDefaultStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.modDefaultStops)
+        colDefaultStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         With oTradeCondition
 
@@ -396,7 +396,7 @@ Partial Module modDBUpdates
             .VirtualType = oReader.ReadInt16
             oReader.ReadInt32()             ' was ExpirationType
 
-            If .ConditionType = ITradeCondition.enuConditionType.Order Or .ConditionType = ITradeCondition.enuConditionType.StopOrOrder Then
+            If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                 ' A count of zero leaves the condition with no orders.
                 nOrderCount = oReader.ReadInt32
                 For nOrderIndex = 0 To nOrderCount - 1
@@ -407,7 +407,7 @@ Partial Module modDBUpdates
 
             End If
 
-            If (.ConditionType = ITradeCondition.enuConditionType.Stop Or .ConditionType = ITradeCondition.enuConditionType.StopOrOrder) AndAlso .VirtualType = ITradeCondition.enuVirtualType.Standard Then
+            If (.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or .ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso .VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
                 nParamStrLen = oReader.ReadByte()
                 sParamStop = New String(oReader.ReadChars(nParamStrLen))
@@ -436,10 +436,10 @@ Partial Module modDBUpdates
 
                 Else
                     .Stop = Nothing
-                    If .ConditionType = ITradeCondition.enuConditionType.StopOrOrder Then
-                        .ConditionType = ITradeCondition.enuConditionType.Order
+                    If .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        .ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        .ConditionType = ITradeCondition.enuConditionType.None
+                        .ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For nParamIndex = 0 To nParameterCount - 1
@@ -519,7 +519,7 @@ Partial Module modDBUpdates
             ' Option and spread orders always carry the roll and expiration periods. The contract
             ' itself is stored only once the order has been submitted, so a writer must follow the
             ' same two conditions.
-            If .OrderClass = IOrder.enuOrderClass.Option OrElse .OrderClass = IOrder.enuOrderClass.Spread Then
+            If .OrderClass = IOrder.enuOrderClass.enuCall OrElse .OrderClass = IOrder.enuOrderClass.enuSpread Then
                 .OptionRoll = oBin.ReadInt32()                          ' Days From Expire to Roll, a period
                 .OptionExpiration = oBin.ReadInt32()                    ' Days To Expire, a period
                 ' This value is read only to move past its four bytes.

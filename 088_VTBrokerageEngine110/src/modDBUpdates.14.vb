@@ -127,8 +127,8 @@ Partial Module modDBUpdates
 
             oTran.sOrderNumber = SyvaNo.CBinaryUtils.StringFromBinary(oReader)
             oTran.dTransDate = Date.FromOADate(oReader.ReadDouble)
-            oTran.nOrderAction = DirectCast(oReader.ReadInt16, IOrder.enuOrderAction)
-            oTran.nOrderType = DirectCast(oReader.ReadInt16, IOrder.enuOrderType)
+            oTran.nOrderAction = CType(oReader.ReadInt16, IOrder.enuOrderAction)
+            oTran.nOrderType = CType(oReader.ReadInt16, IOrder.enuOrderType)
             oTran.fQuantity = oReader.ReadSingle
             oTran.dPrice = oReader.ReadDouble
             oTran.dCommission = oReader.ReadDouble
@@ -150,7 +150,7 @@ Partial Module modDBUpdates
 
         ' Option contract data is present only for option positions and always comes last. Reading
         ' it for any other symbol type would run past the record.
-        If oPos.SymbolType = enuSymbolType.SymbolType_Options Then
+        If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oPos.OptionContract = New ZenveLor.COption
             oPos.OptionContract.FromBinary(oReader)
         End If
@@ -396,7 +396,7 @@ Partial Module modDBUpdates
 
 
         ' The option contract is stored only for option symbols and must be the last thing read.
-        If oOrder.SymbolType = enuSymbolType.SymbolType_Options Then
+        If oOrder.SymbolType = enuSymbolType.enuSymbolTypeOption Then
             oOrder.OptionContract = New ZenveLor.COption
             oOrder.OptionContract.FromBinary(oReader)
         End If
@@ -629,7 +629,7 @@ Partial Module modDBUpdates
         ' skipped below.
         oWriter.Write(oTradeStep.Conditions.Count)
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType = ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 'Do not save no condition conditions
                 Continue For
             End If
@@ -663,7 +663,7 @@ Partial Module modDBUpdates
         Dim sParametername As String
         Dim fParameterValue As Single
         ' The stop names known to the utility, used to re-create each saved stop by name.
-        Dim sList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stops)
+        Dim sList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ZenveLor.ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ZenveLor.ITradeCondition.enuVirtualType)
@@ -672,8 +672,8 @@ Partial Module modDBUpdates
         oReader.ReadInt32() 'holder for condition and drawing object pointers
 
         ' The order block exists only for Orders and Orders_And_Stop conditions.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders Or _
-           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders_And_Stop Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
             nNumOrders = oReader.ReadInt32
 
@@ -689,12 +689,12 @@ Partial Module modDBUpdates
 
         'The Stop Condition data is only saved if the trade Condition is type Stop or Stop and Order and
         'it is not a Virtual type
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Stop Or _
-           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders_And_Stop Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
             ' Stop data is stored only for non-virtual stop conditions. Virtual ones go straight
             ' to the trailing fields.
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
                 ' The stop name length is a single byte, so names are limited to 255 characters.
                 nStopNameLen = oReader.ReadByte()
@@ -738,12 +738,12 @@ Partial Module modDBUpdates
                     ' Without a usable stop the condition is downgraded: Orders_And_Stop becomes
                     ' Orders, and Stop becomes None.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders_And_Stop Then
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                         'If the order part of the condition still exists keep it and make the condition Order only
-                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.Orders
+                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuOrder
                     Else
                         'If the order part of the condition no longer exists, set it to none.
-                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuUndefined
                     End If
                     'read the throw away parameters
                     For nParmenterIndex = 0 To nNumParameters - 1
@@ -815,15 +815,15 @@ Partial Module modDBUpdates
         oTradePlanOrder.SubmittedPrice = oBin.ReadDouble
         oTradePlanOrder.ExecutedPrice = oBin.ReadDouble
         ' The option fields are stored only for option and combination orders.
-        If oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.Option_ OrElse _
-            oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.Combination Then
+        If oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.enuCall OrElse _
+            oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.enuSpread Then
             oTradePlanOrder.OptionRoll = oBin.ReadInt32
             oTradePlanOrder.OptionExpiration = oBin.ReadInt32
             ' DaysOfDecay is read and discarded; the three settings after it are not in this
             ' layout and get fixed defaults.
             oBin.ReadInt32() 'DaysOfDecay
             oTradePlanOrder.OptionITM = True
-            oTradePlanOrder.OptionOffset = ZenveLor.IOptionable.enuMoneyOffset.OutOfMoney
+            oTradePlanOrder.OptionOffset = ZenveLor.IOptionable.enuMoneyOffset.enuStrike
             oTradePlanOrder.OptionOffsetAmount = 1!
             ' An option contract was saved only for an order that had been submitted.
             If oTradePlanOrder.OrderSubmitted = True Then

@@ -51,7 +51,7 @@ Partial Friend Module modDBUpdates
 			If nIndex1 = 0 Then
 				If oTradeStep.Conditions.Count > 0 Then
 					If oTradeStep.Conditions(0).Orders.Count > 0 Then
-						oTradePlan.LongSide = (oTradeStep.Conditions(0).Orders(0).OrderAction = IOrder.enuOrderAction.nOrderActionBuy)
+						oTradePlan.LongSide = (oTradeStep.Conditions(0).Orders(0).OrderAction = IOrder.enuOrderAction.enuBuy)
 					End If
 				End If
 			End If
@@ -111,7 +111,7 @@ Partial Friend Module modDBUpdates
 	''' be rebuilt.
 	''' </summary>
 	Private Sub TradeConditionFromBinary2010PR3L(ByVal oReader As BinaryReader, ByVal oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
-           Dim oStops As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.nSDKStops)
+           Dim oStops As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 		Dim sStopName As String
 		Dim sParamName As String
 		Dim nArrayLen As Integer
@@ -562,7 +562,7 @@ Partial Friend Module modDBUpdates
 					If oTradeStep.Conditions(0).Orders.Count > 0 Then
 						' A buy as the first order of the first step's first condition marks
 						' the plan as long.
-						oTradePlan.LongSide = (oTradeStep.Conditions(0).Orders(0).OrderAction = IOrder.enuOrderAction.nOrderActionBuy)
+						oTradePlan.LongSide = (oTradeStep.Conditions(0).Orders(0).OrderAction = IOrder.enuOrderAction.enuBuy)
 					End If
 				End If
 			End If

@@ -28,7 +28,7 @@ Partial Friend Module modDBUpdates
 
         oWriter.Write(oTradeStep.Conditions.Count)
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ctConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2011PR3L(oTradeCondition, oWriter)
             End If
         Next oTradeCondition
@@ -54,7 +54,7 @@ Partial Friend Module modDBUpdates
         Dim nOrderCount As Integer
         Dim moSDKCollection As SortedList
 
-        moSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.ctSDKCollectionStops)
+        moSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' Both type codes are read before any branch, because they decide which sections follow.
         ' Orders come for OrderList or Simple. A stop block comes for Stop or Simple, and only
@@ -63,7 +63,7 @@ Partial Friend Module modDBUpdates
 
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeOrderList Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             nOrderCount = oReader.ReadInt32
             For mnOrderCount = 0 To nOrderCount - 1
                 oTradePlanOrder = New CTradePlanOrder
@@ -72,9 +72,9 @@ Partial Friend Module modDBUpdates
             Next mnOrderCount
         End If
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeStop Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.ctVirtualTypeNone Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
                 ' The filter name has a one-byte length prefix, not the 7-bit prefix that
                 ' ReadString uses. Names longer than 255 characters therefore cannot appear in
@@ -109,10 +109,10 @@ Partial Friend Module modDBUpdates
                     ' downgraded. Simple keeps its orders and becomes OrderList. A pure Stop
                     ' condition becomes None, since it has nothing left to act on.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeOrderList
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeNone
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     ' The stop's parameters, entry option, close-price flag and unit are still
@@ -186,7 +186,7 @@ Partial Friend Module modDBUpdates
         ' The option fields exist in the stream only for single-option and spread orders. A
         ' contract record follows only if the order was submitted. Other order classes end right
         ' after ExecutedPrice.
-        If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ctOrderClassSingleOption OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ctOrderClassSpread Then
+        If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuSpread Then
             oTradePlanOrder.OptionRoll = CInt(oBin.ReadInt32())
             oTradePlanOrder.OptionExpiration = CInt(oBin.ReadInt32())
             oTradePlanOrder.OptionITM = CBool(oBin.ReadBoolean())
@@ -377,7 +377,7 @@ Partial Friend Module modDBUpdates
             If mnStepCount = 0 Then
                 If moTradeStep.Conditions.Count > 0 Then
                     If moTradeStep.Conditions.Item(0).Orders.Count > 0 Then
-                        oTradePlan.LongSide = (moTradeStep.Conditions.Item(0).Orders(0).OrderAction = IOrder.enuOrderAction.ctOrderActionBuy)
+                        oTradePlan.LongSide = (moTradeStep.Conditions.Item(0).Orders(0).OrderAction = IOrder.enuOrderAction.enuBuy)
                     End If
                 End If
             End If
@@ -443,7 +443,7 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.UnderlyerClose)
         oWriter.Write(oTradeStep.Conditions.Count)
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ctConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2011PR3X(oTradeCondition, oWriter)
             End If
         Next oTradeCondition
@@ -469,7 +469,7 @@ Partial Friend Module modDBUpdates
         Dim nOrderCount As Integer
         Dim moSDKCollection As SortedList
 
-        moSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.ctSDKCollectionStops)
+        moSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' The layout is the same as in TradeConditionFromBinary2011PR3L. The type codes decide
         ' which of the order and stop sections are present.
@@ -477,7 +477,7 @@ Partial Friend Module modDBUpdates
 
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeOrderList Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             nOrderCount = oReader.ReadInt32
             For mnOrderCount = 0 To nOrderCount - 1
                 oTradePlanOrder = New CTradePlanOrder
@@ -486,9 +486,9 @@ Partial Friend Module modDBUpdates
             Next mnOrderCount
         End If
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeStop Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.ctVirtualTypeNone Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
                 mnLength = oReader.ReadByte
                 msFilter = oReader.ReadChars(mnLength)
@@ -517,10 +517,10 @@ Partial Friend Module modDBUpdates
                     ' cannot be built. The skipped reads keep the stream aligned with the trailer
                     ' below.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeSimple Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeOrderList
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConditionTypeNone
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For mnCount = 0 To nParamCount - 1
@@ -587,7 +587,7 @@ Partial Friend Module modDBUpdates
         ' The option block and the contract record follow the same rules as in
         ' OrderDetailsFromBinary2011PR3L. The stream must have been written with those same
         ' conditions.
-        If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ctOrderClassSingleOption OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ctOrderClassSpread Then
+        If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuSpread Then
             oTradePlanOrder.OptionRoll = CInt(oBin.ReadInt32())
             oTradePlanOrder.OptionExpiration = CInt(oBin.ReadInt32())
             oTradePlanOrder.OptionITM = CBool(oBin.ReadBoolean())

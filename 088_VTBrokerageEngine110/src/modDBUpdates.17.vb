@@ -378,7 +378,7 @@ Partial Module modDBUpdates
 
 		oWriter.Write(oTradeStep.Conditions.Count)
 		For Each oCondition As ITradeCondition In oTradeStep.Conditions
-			If oCondition.ConditionType = ITradeCondition.enuConditionType.ctNull Then Continue For
+			If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then Continue For
 			TradeConditionToBinary2013PR2G(oCondition, oWriter)
 		Next
 	End Sub
@@ -452,15 +452,15 @@ Partial Module modDBUpdates
 	Private Sub TradeConditionFromBinary2013PR2G(ByVal oReader As BinaryReader, ByVal oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
 		' The stop-parameter list is fetched once per condition and is used to map a stored stop
 		' name to what CreateStop receives.
-		Dim oParameterStops As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.ctStopParameters)
+		Dim oParameterStops As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
 		oTradeCondition.ConditionType = oReader.ReadInt16
 		oTradeCondition.VirtualType = oReader.ReadInt16
 
 		Dim nBuffer As Single
 		' Only exit and exit-or-confirm conditions carry an order list.
-		If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctExit Or _
-					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctExitorConfirm Then
+		If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 			Dim nNumberOfOrders As Integer = oReader.ReadInt32
 			For M As Integer = 0 To nNumberOfOrders - 1
 				Dim oTradePlanOrder As ITradePlanOrder = New CTradePlanOrder
@@ -471,8 +471,8 @@ Partial Module modDBUpdates
 
 		' The stop block follows the order block and exists only for a confirm condition, or for
 		' exit-or-confirm with no virtual type. This order must match the layout that was written.
-		If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctConfirm) Or _
-				(oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctExitorConfirm And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.vtNull) Then
+		If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+				(oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
 			Dim nLen As Integer
 			Dim sTemp As String
 			Dim nStopParams As Integer
@@ -517,10 +517,10 @@ Partial Module modDBUpdates
 
 				' Without a stop, an exit-or-confirm condition keeps its orders and becomes a
 				' plain exit, while a confirm-only condition is left empty as ctNull.
-				If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctExitorConfirm Then
-					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctExit
+				If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
 				Else
-					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ctNull
+					oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
 				End If
 
 				' Each parameter's name and value are still consumed so the stream position
@@ -595,7 +595,7 @@ Partial Module modDBUpdates
 
 		' Option fields are stored only for option entry and exit orders, and a contract follows
 		' them only when the order was submitted.
-		If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ocOptionEntry Or oTradePlanOrder.OrderClass = IOrder.enuOrderClass.ocOptionExit Then
+		If oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall Or oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut Then
 			oTradePlanOrder.OptionRoll = oBin.ReadInt32
 			oTradePlanOrder.OptionExpiration = oBin.ReadInt32
 			oTradePlanOrder.OptionITM = oBin.ReadBoolean

@@ -83,7 +83,7 @@ Partial Module modDBUpdates
         sSQL = "Select [TradePlanData] From [TemplateData]"
         oRecordset = oDatabase.OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenDynaset)
 
-        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stops)
+        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         Do Until oRecordset.EOF
 
@@ -91,7 +91,7 @@ Partial Module modDBUpdates
             oReader = ReadBinaryData(oRecordset.Fields("TradePlanData"))
             ' Only TradePlanData is selected from templates, so the context is passed as blanks,
             ' -1, None and 0 instead of row values.
-            TradePlanFromBinary2016PR3A("", "", "", "", -1, enuPeriodicity.None, 0, "", oStops, oOTUtility, oReader, oTradePlan)
+            TradePlanFromBinary2016PR3A("", "", "", "", -1, enuPeriodicity.enuPeriodAll, 0, "", oStops, oOTUtility, oReader, oTradePlan)
             oMemStream = New MemoryStream
             oWriter = New BinaryWriter(oMemStream)
             TradePlanToBinary2016PR3A(oTradePlan, oWriter)
@@ -133,7 +133,7 @@ Partial Module modDBUpdates
         sSQL = "Select * From [TradePlans]"
         oRecordset = oDatabase.OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenDynaset)
 
-        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stops)
+        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         Do Until oRecordset.EOF
 
@@ -268,7 +268,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.UnderlyerClose)
         oWriter.Write(oTradeStep.Conditions.Count)
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.Unspecified Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2016PR3A(oCondition, oWriter)
             End If
         Next oCondition
@@ -314,8 +314,8 @@ Partial Module modDBUpdates
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Fill_or_Kill Or _
-           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Immediate_or_Cancel Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             'Read the orders
             nCount = oReader.ReadInt32
             For nIndex2 = 0 To nCount - 1
@@ -326,9 +326,9 @@ Partial Module modDBUpdates
         End If
 
         'Obsolete Stops info
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Regular_Order Or _
-           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Immediate_or_Cancel) AndAlso _
-           oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+           oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso _
+           oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
             'This condition has a stops
             nLen = oReader.ReadByte
@@ -370,10 +370,10 @@ Partial Module modDBUpdates
                 ' Immediate_or_Cancel becomes Fill_or_Kill so the orders already read above are
                 ' kept. A Regular_Order with no usable stop becomes Unspecified, and
                 ' TradeStepToBinary2016PR3A leaves Unspecified conditions out when it writes.
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Immediate_or_Cancel Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Fill_or_Kill
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Unspecified
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 ' When no compiled stop was found, the parameter list and the three trailing stop
                 ' fields are still read and thrown away. This keeps the reader positioned at the
@@ -441,7 +441,7 @@ Partial Module modDBUpdates
         oOrder.ExecutedPrice = oReader.ReadDouble
         ' The option block is present only for OptionSingle and OptionCombo orders. The contract
         ' itself is stored only once the order was submitted.
-        If oOrder.OrderClass = IOrder.enuOrderClass.OptionSingle OrElse oOrder.OrderClass = IOrder.enuOrderClass.OptionCombo Then
+        If oOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oOrder.OrderClass = IOrder.enuOrderClass.enuSpread Then
             oOrder.OptionRoll = oReader.ReadInt32
             oOrder.OptionExpiration = oReader.ReadInt32
             oOrder.OptionITM = oReader.ReadBoolean
@@ -452,7 +452,7 @@ Partial Module modDBUpdates
                 oOrder.OptionContract = New COption
                 ' IsFromRealChain is set ahead of FromBinary, and only in Simulation or Replay
                 ' mode. In other modes, COption's own default stands.
-                If goGlobals.Mode = enuMode.Simulation Or goGlobals.Mode = enuMode.Replay Then
+                If goGlobals.Mode = enuMode.SIMULATION_MODE Or goGlobals.Mode = enuMode.GAME_MODE Then
                     oOrder.OptionContract.IsFromRealChain = False
                 End If
                 oOrder.OptionContract.FromBinary(oReader)

@@ -14,14 +14,13 @@ Imports ZenveLor.IOrder.enuTimeInForce
 Imports ZenveLor.IOptionable.enuMoneyOffset
 Imports ZenveLor.enuPeriodicity
 Imports ZenveLor.IOrder.enuOrderClass
-Imports ZenveLor.ITradeCondition
+Imports enuConditionType = ZenveLor.ITradeCondition.enuConditionType
+Imports enuVirtualType = ZenveLor.ITradeCondition.enuVirtualType
+Imports enuOrderClass = ZenveLor.IOrder.enuOrderClass
 Imports ZenveLor.ITradeCondition.enuVirtualType
-Imports ZenveLor.IOrder
 Imports ZenveLor.IOrder.enuOrderEvent
 Imports ZenveLor.IOrder.enuOffsetDirection
 Imports ZenveLor.IOrder.enuOffsetUnit
-Imports ZenveLor.ITradePlan
-Imports ZenveLor.ITradeStep
 Imports ZenveLor.IOrder.enuOrderAction
 Imports ZenveLor.INSStops.enuEntryCalcOptions
 Imports ZenveLor.ITradePlanTemplate.enuTradePlanBase
@@ -107,7 +106,7 @@ Partial Friend Module modDBUpdates
         sSQL = "Select [TradePlanData] From [TemplateData]"
         oRS = oDatabase.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
         ' The stop collection is fetched once and shared by every row.
-        colSDKCollection = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.Stops)
+        colSDKCollection = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.enuStops)
 
         Do While oRS.EOF = False
 
@@ -163,7 +162,7 @@ Partial Friend Module modDBUpdates
 
         sSQL = "Select * From [TradePlans]"
         oRS = oDatabase.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
-        colSDKCollection = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.Stops)
+        colSDKCollection = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.enuStops)
 
         Do While oRS.EOF = False
 
@@ -325,7 +324,7 @@ Partial Friend Module modDBUpdates
 
         For Each oTradeCondition In oTradeStep.Conditions
 
-            If (oTradeCondition.ConditionType <> enuConditionType.NoCondition) Then
+            If (oTradeCondition.ConditionType <> enuConditionType.enuUndefined) Then
                 TradeConditionToBinary2016PR3D(oTradeCondition, oWriter)
             End If
 
@@ -386,8 +385,8 @@ Partial Friend Module modDBUpdates
         ' The order block exists only for Exceeds and Implied conditions. The stop block below
         ' exists only for Hit or Implied with VirtualType None. Both tests use ConditionType
         ' exactly as it was read.
-        If (oTradeCondition.ConditionType = enuConditionType.Exceeds) Or _
-           (oTradeCondition.ConditionType = enuConditionType.Implied) Then
+        If (oTradeCondition.ConditionType = enuConditionType.enuOrder) Or _
+           (oTradeCondition.ConditionType = enuConditionType.enuBoth) Then
 
             ' Read the execution/queuing options
             nCount = oReader.ReadInt32()
@@ -400,8 +399,8 @@ Partial Friend Module modDBUpdates
         End If
 
         ' If this a stop (correct types and version) then we need to restore the Stop
-        If ((oTradeCondition.ConditionType = enuConditionType.Hit) Or _
-            (oTradeCondition.ConditionType = enuConditionType.Implied)) AndAlso (oTradeCondition.VirtualType = enuVirtualType.None) Then
+        If ((oTradeCondition.ConditionType = enuConditionType.enuVirtual) Or _
+            (oTradeCondition.ConditionType = enuConditionType.enuBoth)) AndAlso (oTradeCondition.VirtualType = enuVirtualType.enuStop) Then
             ' The stop name's length is a single byte, so a stored name holds at most 255
             ' characters. It is not the 7-bit length prefix that ReadString uses.
             nStrLen = oReader.ReadByte
@@ -446,10 +445,10 @@ Partial Friend Module modDBUpdates
                 oTradeCondition.Stop = Nothing
 
                 ' Change too a Exceeds which does not have a Stop defined
-                If (oTradeCondition.ConditionType = enuConditionType.Implied) Then
-                    oTradeCondition.ConditionType = enuConditionType.Exceeds
+                If (oTradeCondition.ConditionType = enuConditionType.enuBoth) Then
+                    oTradeCondition.ConditionType = enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = enuConditionType.NoCondition
+                    oTradeCondition.ConditionType = enuConditionType.enuUndefined
                 End If
 
                 ' Even though the stop is discarded, its parameters and trailing fields are still
@@ -483,11 +482,11 @@ Partial Friend Module modDBUpdates
         ' The old layout has no multi-leg fields, so every decoded condition gets these fixed
         ' values.
         oTradeCondition.MultiLegOrder = False
-        oTradeCondition.MultiLegOrderType = ZenveLor.IOrder.enuOrderType.CustomSpread
-        oTradeCondition.MultiLegOrderTIF = ZenveLor.IOrder.enuTimeInForce.GoodTillCancel
+        oTradeCondition.MultiLegOrderType = ZenveLor.IOrder.enuOrderType.enuMarket
+        oTradeCondition.MultiLegOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuGTC
         oTradeCondition.MultiLegOrderLevel = 0
         oTradeCondition.MultiLegOrderLevelUnit = 0
-        oTradeCondition.MultiLegOffsetDirection = ZenveLor.IOrder.enuOffsetDirection.None
+        oTradeCondition.MultiLegOffsetDirection = ZenveLor.IOrder.enuOffsetDirection.enuAboveClose
 
     End Sub
 
@@ -543,7 +542,7 @@ Partial Friend Module modDBUpdates
         oOrder.ExecutedPrice = oReader.ReadDouble()
 
         ' The option block exists only for Spread and Option orders.
-        If (oOrder.OrderClass = enuOrderClass.Spread) OrElse (oOrder.OrderClass = enuOrderClass.Option) Then
+        If (oOrder.OrderClass = enuOrderClass.enuSpread) OrElse (oOrder.OrderClass = enuOrderClass.enuCall) Then
             oOrder.OptionRoll = oReader.ReadInt32
             oOrder.OptionExpiration = oReader.ReadInt32
             oOrder.OptionITM = oReader.ReadBoolean
@@ -554,7 +553,7 @@ Partial Friend Module modDBUpdates
             ' Only due this for submitted orders, option will be removed when executed
             If oOrder.OrderSubmitted Then
                 oOrder.OptionContract = New COption
-                If VelnoMex.modUtilityMain.goGlobals.Mode = enuMode.SimTradingDelayed Or VelnoMex.modUtilityMain.goGlobals.Mode = enuMode.SimTradingRealTime Then
+                If VelnoMex.modUtilityMain.goGlobals.Mode = enuMode.SIMULATION_MODE Or VelnoMex.modUtilityMain.goGlobals.Mode = enuMode.SIMULATION_MODE Then
                     '-- Because we are simulating, the option could be from the real option chain so we must set False here to tell the FromBinary()
                     '-- function to check for a virtual chain match
                     oOrder.OptionContract.IsFromRealChain = False

@@ -28,27 +28,27 @@ Partial Module modDBUpdates
         Dim sSQL As String
 
         oTableDef = oDatabase.TableDefs("HistoricalOrders")
-        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.NONE)
+        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.enuPeriodInvalid)
         CreateDBField(oTableDef, "Compression", DAO.DataTypeEnum.dbInteger, True, 0)
 
         SetDBFieldDescription(oTableDef.Fields("Periodicity"), "Periodicity of the order.")
         SetDBFieldDescription(oTableDef.Fields("Compression"), "Compression of the order.")
 
         ' Existing rows are filled explicitly here rather than relying on the field default.
-        sSQL = "Update [HistoricalOrders] Set [Periodicity] = " & enuPeriodicity.NONE & "," & _
+        sSQL = "Update [HistoricalOrders] Set [Periodicity] = " & enuPeriodicity.enuPeriodInvalid & "," & _
             "     [Compression] = " & 0
 
         oDatabase.Execute(sSQL)
 
         oTableDef = Nothing
         oTableDef = oDatabase.TableDefs("OpenOrders")
-        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.NONE)
+        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.enuPeriodInvalid)
         CreateDBField(oTableDef, "Compression", DAO.DataTypeEnum.dbInteger, True, 0)
 
         SetDBFieldDescription(oTableDef.Fields("Periodicity"), "Periodicity of the order.")
         SetDBFieldDescription(oTableDef.Fields("Compression"), "Compression of the order.")
 
-        sSQL = "Update [OpenOrders] Set [Periodicity] = " & enuPeriodicity.NONE & "," & _
+        sSQL = "Update [OpenOrders] Set [Periodicity] = " & enuPeriodicity.enuPeriodInvalid & "," & _
             "     [Compression] = " & 0
 
         oDatabase.Execute(sSQL)
@@ -64,26 +64,26 @@ Partial Module modDBUpdates
         Dim sSQL As String
 
         oTableDef = oDatabase.TableDefs("HistoricalPositions")
-        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.NONE)
+        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.enuPeriodInvalid)
         CreateDBField(oTableDef, "Compression", DAO.DataTypeEnum.dbInteger, True, 0)
 
         SetDBFieldDescription(oTableDef.Fields("Periodicity"), "Periodicity of the position.")
         SetDBFieldDescription(oTableDef.Fields("Compression"), "Compression of the position.")
 
-        sSQL = "Update [HistoricalPositions] Set [Periodicity] = " & enuPeriodicity.NONE & "," & _
+        sSQL = "Update [HistoricalPositions] Set [Periodicity] = " & enuPeriodicity.enuPeriodInvalid & "," & _
             "     [Compression] = " & 0
 
         oDatabase.Execute(sSQL)
 
         oTableDef = Nothing
         oTableDef = oDatabase.TableDefs("OpenPositions")
-        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.NONE)
+        CreateDBField(oTableDef, "Periodicity", DAO.DataTypeEnum.dbInteger, True, enuPeriodicity.enuPeriodInvalid)
         CreateDBField(oTableDef, "Compression", DAO.DataTypeEnum.dbInteger, True, 0)
 
         SetDBFieldDescription(oTableDef.Fields("Periodicity"), "Periodicity of the position.")
         SetDBFieldDescription(oTableDef.Fields("Compression"), "Compression of the position.")
 
-        sSQL = "Update [OpenPositions] Set [Periodicity] = " & enuPeriodicity.NONE & "," & _
+        sSQL = "Update [OpenPositions] Set [Periodicity] = " & enuPeriodicity.enuPeriodInvalid & "," & _
             "     [Compression] = " & 0
 
         oDatabase.Execute(sSQL)
@@ -119,8 +119,8 @@ Partial Module modDBUpdates
             sSymbol = ScreenForNull(oRecordset.Fields("Symbol").Value, "")
             sCountry = ScreenForNull(oRecordset.Fields("Country").Value, "")
             sExchange = ScreenForNull(oRecordset.Fields("Exchange").Value, "")
-            nSymbolType = ScreenForNull(oRecordset.Fields("SymbolType").Value, enuSymbolType.NONE)
-            nPeriodicity = ScreenForNull(oRecordset.Fields("Periodicity").Value, enuPeriodicity.NONE)
+            nSymbolType = ScreenForNull(oRecordset.Fields("SymbolType").Value, enuSymbolType.enuSymbolTypeInvalid)
+            nPeriodicity = ScreenForNull(oRecordset.Fields("Periodicity").Value, enuPeriodicity.enuPeriodInvalid)
             nCompression = ScreenForNull(oRecordset.Fields("Compression").Value, 0)
 
             UpdateOpenOrdersPR2C(oDatabase, sBrokerage, sAccountNumber, sSymbol, _
@@ -234,9 +234,9 @@ Partial Module modDBUpdates
         oDatabase.Execute(sSQL)
 
         'Remove Pre-Trade Orders
-        sSQL = "Delete From [HistoricalOrders] Where [Event] <> " & IOrder.enuOrderEvent.Executed & " AND " & _
-                "      [Event] <> " & IOrder.enuOrderEvent.Canceled & " AND " & _
-                "      [Event] <> " & IOrder.enuOrderEvent.Doomed
+        sSQL = "Delete From [HistoricalOrders] Where [Event] <> " & IOrder.enuOrderEvent.enuOrderExecuted & " AND " & _
+                "      [Event] <> " & IOrder.enuOrderEvent.enuOrderCanceled & " AND " & _
+                "      [Event] <> " & IOrder.enuOrderEvent.enuOrderExpired
         oDatabase.Execute(sSQL)
 
         ' The version is written only after every other step has run. A run that throws partway
@@ -373,7 +373,7 @@ Partial Module modDBUpdates
         If oBin Is Nothing = False Then
             oTradePlan = New CTradePlan
             ' A template belongs to no account or symbol, so these fields are passed empty.
-            TradePlanFromBinary3G("", "", "", "", enuSymbolType.NONE, CType(255, enuPeriodicity), 0, oOTUtility, oBin, oTradePlan)
+            TradePlanFromBinary3G("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, CType(255, enuPeriodicity), 0, oOTUtility, oBin, oTradePlan)
             oBin.Close()
         End If
 
@@ -412,7 +412,7 @@ Partial Module modDBUpdates
 
             oWriter.Write(.Conditions.Count) 'Save Conditions Collection
             For Each oTradeCondition In .Conditions
-                If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+                If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary3G(oWriter, oTradeCondition)
                 End If
             Next oTradeCondition
@@ -498,8 +498,8 @@ Partial Module modDBUpdates
             .VirtualType = oReader.ReadInt16
 
             'Load Orders...
-            If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PlaceOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CancelOrder Then
+            If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
                 ' The details are read into Orders(0), so they reach the order added here only
                 ' when the collection started empty.
                 .Orders.Add(New CTradePlanOrder)
@@ -507,9 +507,9 @@ Partial Module modDBUpdates
             End If
 
             'Load the Stop
-            If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.DefaultStop Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CancelStop _
-            And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None) Then
+            If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth _
+            And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
                 ' The stop name carries a one-byte length prefix, so it holds at most 255
                 ' characters. A 12-character name is stored as the byte 12 followed by its 12
                 ' characters.
@@ -536,10 +536,10 @@ Partial Module modDBUpdates
                 Else
                     ' Without a stop that can be created, a CancelStop becomes a plain CancelOrder
                     ' and a DefaultStop becomes None.
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CancelStop Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CancelOrder
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For nIndex = 0 To nCount - 1

@@ -145,24 +145,24 @@ Partial Module modDBUpdates
         ' Buy 5 and sell 7 give 6.
         oCommissions.CommissionStocks = (nCommStocksBuy + nCommStocksSell) / 2.0
         '
-        oCommissions.CommissionReferenceStocks = enuCommissionReference.Shares
+        oCommissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract
         oCommissions.IncrementalCommissionEnabled = False
         oCommissions.IncrementalCommission = 0.005
         oCommissions.IncrementalCommissionLimit = 500
-        oCommissions.IncrementalCommissionType = enuCalculationMethod.Percentage
+        oCommissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.MaxCommissionEnabled = False
         oCommissions.MaxCommission = 10
-        oCommissions.MaxCommissionType = enuCalculationMethod.Percentage
+        oCommissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.MinCommissionEnabled = False
         oCommissions.MinCommission = 1
         oCommissions.CommissionFunds = 0
-        oCommissions.CommissionTypeFunds = enuCalculationMethod.Percentage
+        oCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.CommissionFutures = 2
-        oCommissions.CommissionTypeFutures = enuCalculationMethod.Percentage
-        oCommissions.CommissionReferenceFutures = enuCommissionReference.Shares
+        oCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodPercent
+        oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
         oAccount.Commissions.SetCommissions(oCommissions)
         '
-        oAccount.TaxType = IAccount.enuTaxType.NA
+        oAccount.TaxType = IAccount.enuTaxType.enuPaper
         ' Twelve Doubles, a Single and an Int32 follow in this fixed order before the transaction
         ' count.
         oAccount.Credit = oReader.ReadDouble
@@ -380,24 +380,24 @@ Partial Module modDBUpdates
         ' sell 7 give 6.
         oCommissions.CommissionStocks = (nCommStocksBuy + nCommStocksSell) / 2.0
         '
-        oCommissions.CommissionReferenceStocks = enuCommissionReference.Shares
+        oCommissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract
         oCommissions.IncrementalCommissionEnabled = False
         oCommissions.IncrementalCommission = 0.005
         oCommissions.IncrementalCommissionLimit = 500
-        oCommissions.IncrementalCommissionType = enuCalculationMethod.Percentage
+        oCommissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.MaxCommissionEnabled = False
         oCommissions.MaxCommission = 10
-        oCommissions.MaxCommissionType = enuCalculationMethod.Percentage
+        oCommissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.MinCommissionEnabled = False
         oCommissions.MinCommission = 1
         oCommissions.CommissionFunds = 0
-        oCommissions.CommissionTypeFunds = enuCalculationMethod.Percentage
+        oCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodPercent
         oCommissions.CommissionFutures = 2
-        oCommissions.CommissionTypeFutures = enuCalculationMethod.Percentage
-        oCommissions.CommissionReferenceFutures = enuCommissionReference.Shares
+        oCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodPercent
+        oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
         oAccount.Commissions.SetCommissions(oCommissions)
         '
-        oAccount.TaxType = IAccount.enuTaxType.NA
+        oAccount.TaxType = IAccount.enuTaxType.enuPaper
         ' Twelve Doubles, a Single and an Int32 follow in this fixed order before the transaction
         ' count.
         oAccount.Credit = oReader.ReadDouble

@@ -465,32 +465,32 @@ Partial Module modDBUpdates
         ' percent, so 0.1 and 0.3 give 0.2. The other commission settings below are fixed defaults
         ' and are not read from the blob.
         tCommissions.CommissionStocks = (dEntryCommission + dExioCommission) / 2
-        tCommissions.CommissionReferenceStocks = enuCommissionReference.cmrPercent
+        tCommissions.CommissionReferenceStocks = enuCommissionReference.enuTrade
 
         tCommissions.IncrementalCommissionEnabled = False
         tCommissions.IncrementalCommission = 0.005
         tCommissions.IncrementalCommissionLimit = 500
-        tCommissions.IncrementalCommissionType = enuCalculationMethod.cmtPerTrade
+        tCommissions.IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodNet
 
         tCommissions.MaxCommissionEnabled = False
         tCommissions.MaxCommission = 10
-        tCommissions.MaxCommissionType = enuCalculationMethod.cmtPerTrade
+        tCommissions.MaxCommissionType = enuCalculationMethod.enuCalculationMethodNet
 
         tCommissions.MinCommissionEnabled = False
         tCommissions.MinCommission = 1
 
         tCommissions.CommissionFunds = 0
-        tCommissions.CommissionTypeFunds = enuCalculationMethod.cmtPerTrade
+        tCommissions.CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
 
         tCommissions.CommissionFutures = 2.0
-        tCommissions.CommissionTypeFutures = enuCalculationMethod.cmtPerTrade
-        tCommissions.CommissionReferenceFutures = enuCommissionReference.cmrPercent
+        tCommissions.CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodNet
+        tCommissions.CommissionReferenceFutures = enuCommissionReference.enuTrade
 
         ' Building the commissions reads nothing from the stream. Reading resumes at Credit, right
         ' after the slippage double.
         oAccount.Commissions.SetCommissions(tCommissions)
 
-        oAccount.TaxType = IAccount.enuTaxType.txtWashSale1262
+        oAccount.TaxType = IAccount.enuTaxType.enuTaxable
         oAccount.Credit = oReader.ReadDouble()
         oAccount.CurrentCash = oReader.ReadDouble()
         oAccount.CurrentBP = oReader.ReadDouble()

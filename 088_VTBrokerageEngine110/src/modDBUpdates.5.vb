@@ -209,24 +209,24 @@ Partial Friend Module modDBUpdates
             ' 0.03 give 0.02. The rest of the commission settings below are fixed values, not read
             ' from the record.
             .CommissionStocks = (dCommissionMinor + dCommissionStocks) / 2
-            .CommissionReferenceStocks = enuCommissionReference.PerUnit
+            .CommissionReferenceStocks = enuCommissionReference.enuShareContract
             .IncrementalCommissionEnabled = False
             .IncrementalCommission = 0.005
             .IncrementalCommissionLimit = 500
-            .IncrementalCommissionType = enuCalculationMethod.ClassInstance
+            .IncrementalCommissionType = enuCalculationMethod.enuCalculationMethodNet
             .MaxCommissionEnabled = False
             .MaxCommission = 10
-            .MaxCommissionType = enuCalculationMethod.ClassInstance
+            .MaxCommissionType = enuCalculationMethod.enuCalculationMethodNet
             .MinCommissionEnabled = False
             .MinCommission = 1
             .CommissionFunds = 0
-            .CommissionTypeFunds = enuCalculationMethod.ClassInstance
+            .CommissionTypeFunds = enuCalculationMethod.enuCalculationMethodNet
             .CommissionFutures = 2
-            .CommissionTypeFutures = enuCalculationMethod.ClassInstance
-            .CommissionReferenceFutures = enuCommissionReference.PerUnit
+            .CommissionTypeFutures = enuCalculationMethod.enuCalculationMethodNet
+            .CommissionReferenceFutures = enuCommissionReference.enuShareContract
         End With
         oAccount.Commissions.SetCommissions(oCommissions)
-        oAccount.TaxType = IAccount.enuTaxType.NewIBType
+        oAccount.TaxType = IAccount.enuTaxType.enuTaxable
         oAccount.Credit = oReader.ReadDouble()
         oAccount.CurrentCash = oReader.ReadDouble()
         oAccount.CurrentBP = oReader.ReadDouble()
@@ -439,7 +439,7 @@ Partial Friend Module modDBUpdates
                     For Each oCondition In oTradeStep.Conditions
                         ' Only EntryOrders and StopProfit conditions carry orders, as
                         ' TradeConditionFromBinary5A adds an order only for those types.
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.EntryOrders Or oCondition.ConditionType = ITradeCondition.enuConditionType.StopProfit Then
+                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                             For Each oOrder In oCondition.Orders
                                 oOrder.TimeLimit = 5
                             Next
@@ -547,7 +547,7 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ZenveLor.ITradeCondition
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType = ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 ' Don't save conditions without a type
             Else
                 TradeConditionToBinary5A(oCondition, oWriter)
@@ -566,23 +566,23 @@ Partial Friend Module modDBUpdates
         Dim sName As String, nNumParameters As Int32
         Dim nNumStopParameters As Int32, nStopParameterName As String
         Dim nIndex As Int32, nNumChars As Int16
-        Dim aStopNames As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.Stops)
+        Dim aStopNames As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.enuStops)
         Dim nParameterValue As Single
 
         oTradeCondition.ConditionType = oReader.ReadInt16()
         oTradeCondition.VirtualType = oReader.ReadInt16()
 
         ' Entry orders
-        If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.EntryOrders Or _
-            oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.StopProfit Then
+        If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             OrderDetailsFromBinary5A(oReader, oTradeCondition.Orders(0))
         End If
 
         ' Stop
-        If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.StopLoss Or _
-            oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.StopProfit Then
-            If oTradeCondition.VirtualType = ZenveLor.ITradeCondition.enuVirtualType.None Then
+        If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuBoth Then
+            If oTradeCondition.VirtualType = ZenveLor.ITradeCondition.enuVirtualType.enuStop Then
                 ' The name length is one byte, so stop and parameter names are at most 255
                 ' characters.
                 nNumChars = oReader.ReadByte()
@@ -613,10 +613,10 @@ Partial Friend Module modDBUpdates
                     oTradeCondition.Stop = Nothing
 
                     ' Set the condition to just entry order if it is stop profit and stop loss
-                    If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.StopProfit Then
-                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.EntryOrders
+                    If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     ' The stop block is still read in full, in the same order as above, so the

@@ -50,7 +50,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ITradeCondition
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5D(oCondition, oWriter)
             End If
         Next
@@ -69,13 +69,13 @@ Partial Module modDBUpdates
         Dim sParam As String
         Dim fValue As Single
 
-        Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.eStops)
+        Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Order) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
 
             ' Orders(0) is the order just added only while a new condition starts with an empty
             ' order list.
@@ -83,9 +83,9 @@ Partial Module modDBUpdates
             OrderDetailsFromBinary5D(oReader, oTradeCondition.Orders(0))
         End If
 
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Stop) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
 
             ' The key length is a single byte, so a key holds at most 255 characters. ReadChars
             ' counts characters in the reader's encoding, not bytes.
@@ -125,10 +125,10 @@ Partial Module modDBUpdates
                 ' Stop becomes None.
                 oTradeCondition.Stop = Nothing
 
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Order
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 For nOffset = 0 To nNumParams - 1
@@ -642,7 +642,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ITradeCondition
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5K(oCondition, oWriter)
             End If
         Next
@@ -653,13 +653,13 @@ Partial Module modDBUpdates
     Private Sub TradeConditionFromBinary5K(ByVal oReader As BinaryReader, ByVal oOTUtility As IOTUtility, _
                                            ByRef oTradeCondition As ITradeCondition)
 
-        Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.eStops)
+        Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Order) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
 
             oTradeCondition.Orders().Add(New CTradePlanOrder)
             ' Orders(0) is the order just added only while a new condition starts with an empty
@@ -667,9 +667,9 @@ Partial Module modDBUpdates
             OrderDetailsFromBinary5K(oReader, oTradeCondition.Orders(0))
         End If
 
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Stop) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
 
             Dim lCount As Integer = oReader.ReadByte
             Dim sKey As String = New String(oReader.ReadChars(lCount))
@@ -704,10 +704,10 @@ Partial Module modDBUpdates
                 ' demote Both to Order and Stop to None.
                 oTradeCondition.Stop = Nothing
 
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Order
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 Dim nOffset As Integer

@@ -5,7 +5,8 @@ Imports System.IO
 Imports dao
 
 Imports ZenveLor
-Imports ZenveLor.ITradeCondition
+Imports enuConditionType = ZenveLor.ITradeCondition.enuConditionType
+Imports enuVirtualType = ZenveLor.ITradeCondition.enuVirtualType
 
 
 Partial Module modDBUpdates
@@ -257,7 +258,7 @@ Next
 		oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 		oWriter.Write(oTradeStep.Conditions.Count)
 		For Each oCondition In oTradeStep.Conditions
-			If oCondition.ConditionType <> enuConditionType.None Then TradeConditionToBinary2007PR2C(oCondition, oWriter)
+			If oCondition.ConditionType <> enuConditionType.enuUndefined Then TradeConditionToBinary2007PR2C(oCondition, oWriter)
 		Next
 
 	End Sub
@@ -272,7 +273,7 @@ Dim nNumberOfStopParameters As Integer
 Dim nNumberOfStopParameters2 As Integer
 Dim sStopRuleName As String
 Dim sStopParamName As String
-Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.StopRule)
+Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.enuStops)
 Dim sngStopParamValue As Single
 
 		oTradeCondition.ConditionType = oReader.ReadInt16
@@ -281,7 +282,7 @@ Dim sngStopParamValue As Single
 
 		' Only Vanilla and Stop conditions carry an order block, and it comes before any stop rule
 		' data.
-		If oTradeCondition.ConditionType = enuConditionType.Vanilla Or oTradeCondition.ConditionType = enuConditionType.Stop Then
+		If oTradeCondition.ConditionType = enuConditionType.enuOrder Or oTradeCondition.ConditionType = enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New VTTradePlanEngine110.CTradePlanOrder())
             ' The condition is new and this is its only Add, so the order just added is Orders(0).
             OrderDetailsFromBinary2007PR2C(oReader, oTradeCondition.Orders(0))
@@ -289,8 +290,8 @@ Dim sngStopParamValue As Single
 
 		' The stop rule block exists only for Stop or Limit conditions whose VirtualType is Stop.
 		' Other conditions go straight to the trailing fields.
-		If oTradeCondition.ConditionType = enuConditionType.Stop Or oTradeCondition.ConditionType = enuConditionType.Limit Then
-			If oTradeCondition.VirtualType = enuVirtualType.Stop Then
+		If oTradeCondition.ConditionType = enuConditionType.enuBoth Or oTradeCondition.ConditionType = enuConditionType.enuVirtual Then
+			If oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 
 				' The rule name has a one-byte length, so at most 255 characters, and ReadChars
 				' counts characters in the reader's encoding. This differs from the
@@ -321,10 +322,10 @@ Dim sngStopParamValue As Single
                     oTradeCondition.Stop = Nothing
                     ' A Stop condition already read its order above, so it falls back to Vanilla
                     ' and keeps that order. A Limit condition has no order and becomes None.
-                    If oTradeCondition.ConditionType <> enuConditionType.Stop Then
-                        oTradeCondition.ConditionType = enuConditionType.None
+                    If oTradeCondition.ConditionType <> enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = enuConditionType.enuUndefined
                     Else
-                        oTradeCondition.ConditionType = enuConditionType.Vanilla
+                        oTradeCondition.ConditionType = enuConditionType.enuOrder
                     End If
 
                     'read the stop rule information so the rest of the trade plan information isn't corrupted
@@ -567,7 +568,7 @@ Dim dSingle As Double
 			oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 			oWriter.Write(oTradeStep.Conditions.Count)
 			For Each oCondition In oTradeStep.Conditions
-				If oCondition.ConditionType <> enuConditionType.None Then 
+				If oCondition.ConditionType <> enuConditionType.enuUndefined Then 
                 TradeConditionToBinary2007PR3A(oCondition, oWriter)
 				End If
 			Next
@@ -583,19 +584,19 @@ Dim nNumberOfStopParameters As Integer
 Dim nNumberOfStopParameters2 As Integer
 Dim sStopRuleName As String
 Dim sStopParamName As String
-Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.StopRule)
+Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(ZenveLor.IOTUtility.enuSDKCollectionType.enuStops)
 Dim sngStopParamValue As Single
 		
 		oTradeCondition.ConditionType = oReader.ReadInt16
 		oTradeCondition.VirtualType  = oReader.ReadInt16
 				
-		If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.Vanilla Or oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.Stop Then
+		If oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New VTTradePlanEngine110.CTradePlanOrder())
             OrderDetailsFromBinary2007PR3A(oReader, oTradeCondition.Orders(0))
 		End If
 		
-		If oTradeCondition.ConditionType = enuConditionType.Stop Or oTradeCondition.ConditionType = enuConditionType.Limit Then
-			If oTradeCondition.VirtualType = enuVirtualType.Stop Then
+		If oTradeCondition.ConditionType = enuConditionType.enuBoth Or oTradeCondition.ConditionType = enuConditionType.enuVirtual Then
+			If oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 			
 				nLength = oReader.ReadByte
 				sStopRuleName = New String(oReader.ReadChars(nLength))
@@ -616,10 +617,10 @@ Dim sngStopParamValue As Single
                 Else
                     'something went wrong creating the SAX.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType <> enuConditionType.Stop Then
-                        oTradeCondition.ConditionType = enuConditionType.None
+                    If oTradeCondition.ConditionType <> enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = enuConditionType.enuUndefined
                     Else
-                        oTradeCondition.ConditionType = enuConditionType.Vanilla
+                        oTradeCondition.ConditionType = enuConditionType.enuOrder
                     End If
 
                     'read the stop rule information so the rest of the trade plan information isn't corrupted

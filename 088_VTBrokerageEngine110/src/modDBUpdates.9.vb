@@ -308,11 +308,11 @@ Partial Friend Module modDBUpdates
     ' and in the write loop must stay identical, or the reader will misalign. Conditions whose
     ' stop failed to load were set to None on read, so they disappear here.
     For Each oNextCondition In oTradeStep.Conditions
-      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.None Then nConditionCount += 1
+      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nConditionCount += 1
     Next oNextCondition
     oWriter.Write(nConditionCount)
     For Each oNextCondition In oTradeStep.Conditions
-      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.None Then TradeConditionToBinary2007PR3E(oNextCondition, oWriter)
+      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then TradeConditionToBinary2007PR3E(oNextCondition, oWriter)
     Next oNextCondition
   End Sub
 
@@ -331,20 +331,20 @@ Partial Friend Module modDBUpdates
     Dim nValue As Single
 
     ' Stop names are looked up in this list; a name not in it leaves Stop unset.
-    oSDKList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.SDKStops)
+    oSDKList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = oReader.ReadInt16()
     oTradeCondition.VirtualType = oReader.ReadInt16()
     oReader.ReadBoolean()
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Price Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       ' Price and Both carry exactly one order, stored at index 0.
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary2007PR3E(oReader, oTradeCondition.Orders(0))
     End If
 
-    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Stop) Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both) Then
-      If (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None) Then
+    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
+      If (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
         ' The name length is a single byte, so a name holds at most 255 characters. ReadChars
         ' counts characters, not bytes.
         nLength = oReader.ReadByte()
@@ -372,10 +372,10 @@ Partial Friend Module modDBUpdates
           ' Without a usable stop the condition loses its stop part: Both becomes Price, and Stop
           ' becomes None, which the step writer then drops.
           oTradeCondition.Stop = Nothing
-          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Both Then
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Price
+          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
           Else
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
           End If
           ' Skips the parameters, the close-price flag and the unit so the reader stays aligned.
           For nParam = 0 To nParamCount - 1
@@ -623,11 +623,11 @@ Partial Friend Module modDBUpdates
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
     For Each oNextCondition In oTradeStep.Conditions
-      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.None Then nConditionCount += 1
+      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nConditionCount += 1
     Next oNextCondition
     oWriter.Write(nConditionCount)
     For Each oNextCondition In oTradeStep.Conditions
-      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.None Then TradeConditionToBinary2007PR3I(oNextCondition, oWriter)
+      If oNextCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then TradeConditionToBinary2007PR3I(oNextCondition, oWriter)
     Next oNextCondition
   End Sub
 

@@ -404,7 +404,7 @@ Partial Module modDBUpdates
       oReader = ReadBinaryData(oRS.Fields("TradePlanData"))
       ' Templates have no account, symbol or chart columns. Blank strings, -1, None and 0 fill
       ' those arguments, and only the binary data is written back.
-      TradePlanFromBinary2A("", "", "", "", -1, CVTTable.enuPeriodicity.None, 0, oOTUtility, oTradePlan, oReader)
+      TradePlanFromBinary2A("", "", "", "", -1, enuPeriodicity.enuPeriodAll, 0, oOTUtility, oTradePlan, oReader)
       oStream = New MemoryStream
       oWriter = New BinaryWriter(oStream)
       TradePlanToBinary2A(oTradePlan, oWriter)
@@ -606,21 +606,21 @@ Partial Module modDBUpdates
     Dim sStopClass As String
     Dim sParameterName As String
 
-    slSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stops)
+    slSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
     oTradeCondition.ConditionType = CType(oReader.ReadInt16(), ITradeCondition.enuConditionType)
     oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
     ' Order details exist only for Order and Condition_and_Order conditions. Condition_and_Order
     ' reads both the order section and, when not virtual, the stop section.
-    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Order) Or _
-      (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Condition_and_Order) Then
+    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder) Or _
+      (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
       oTradeCondition.Orders.Add(New CTradePlanOrder())
       OrderDetailsFromBinary2A(oReader, oTradeCondition.Orders(0))
     End If
 
-    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Condition) Or _
-      ((oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Condition_and_Order) And _
-      (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None)) Then
+    If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+      ((oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And _
+      (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop)) Then
       ' Names are stored as a one-byte length followed by the characters, so a name is at most
       ' 255 characters.
       nParameterNameLength = oReader.ReadByte()

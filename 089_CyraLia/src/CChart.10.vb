@@ -566,7 +566,7 @@ Partial Public Class CChart
 		End Try
 	End Sub
 
-	Private Sub RenderLine(ByVal nArea As enuChartArea, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal lColor As Integer, ByVal bPixelAdjustHeight As Boolean, Optional ByVal nFlags As enuLineFlags = 0)
+	Private Sub RenderLine(ByVal nArea As enuChartArea, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal lColor As Integer, Optional ByVal bPixelAdjustHeight As Boolean = False, Optional ByVal nFlags As enuLineFlags = 0)
 		Dim fX As Single, fWidth As Single, fY As Single, fHeight As Single, tempType As enuLineFlags
 
 		ConvertCoordinates(nArea, True, fX1, fY1, fX, fY)

@@ -5,7 +5,6 @@ Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 Imports VTVotingEngine110
 Imports VTGraphs110.CIndicatorDisplayGroup
-Imports VTVotingEngine110.modTradeScopeMain
 Imports VTVBA110.modVBA
 Imports ZenveLor.modNumbers
 Imports VTVotingEngine110.frmAdjustWeights

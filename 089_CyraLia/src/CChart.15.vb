@@ -340,9 +340,9 @@ Partial Public Class CChart
             ' The row count must match the labels built in DrawDataValuesWindow: Date plus seven
             ' rows, one more for CloseDate when not time based, two more in debug. Example: line
             ' height 12 with 9 rows gives a window 110 high.
-            nNumLines = TIIf(ZenveLor.modMain.gbDebug Or mbDebug, 10, 8) + TIIf(Not moDP.Period.TimeBased, 1, 0)
+            nNumLines = TIIf(VTVBA110.modVBA.gbDebug Or mbDebug, 10, 8) + TIIf(Not moDP.Period.TimeBased, 1, 0)
         Else
-            nNumLines = TIIf(ZenveLor.modMain.gbDebug Or mbDebug, 9, 7)
+            nNumLines = TIIf(VTVBA110.modVBA.gbDebug Or mbDebug, 9, 7)
         End If
 
         'Formula is:  (total number of lines X line height) + 2

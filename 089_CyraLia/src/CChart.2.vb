@@ -116,7 +116,7 @@ Partial Public Class CChart
 
         ' The key is the graph type's numeric value as a string, so type 3 is stored under "3".
         ' The method returns False when nothing has been saved for that type.
-        vSettings = goGlobals.goIniVB6.LoadBlob(INI_SECT_DEF_GRAPH_SETTINGS, CStr(nGraphType), Nothing)
+        vSettings = goGlobals.goIni.LoadData(INI_SECT_DEF_GRAPH_SETTINGS, CStr(nGraphType), CType(Nothing, Byte()))
         'load it as a byte array.
         GetDefaultSettings = Not (vSettings Is Nothing)
         Exit Function
@@ -129,7 +129,7 @@ Partial Public Class CChart
         ' is saved. Otherwise the method always returns True.
         yBuffer = CType(vSettings, Byte())
 
-        goGlobals.goIniVB6.SaveBlob(INI_SECT_DEF_GRAPH_SETTINGS, CStr(nGraphType), yBuffer)
+        goGlobals.goIni.SaveData(INI_SECT_DEF_GRAPH_SETTINGS, CStr(nGraphType), yBuffer)
         SetDefaultSettings = True
         Exit Function
     End Function

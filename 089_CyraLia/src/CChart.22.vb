@@ -304,7 +304,7 @@ Partial Public Class CChart
                 Not oInd.Name = "Detrend" Then
                 If Not oInd.Proprietary Then
                     If CBool(IIf(bHeatmap, oInd.SupportsHeatmap And Not oInd.Cloud, True)) Then
-                        sCategory = oInd.MenuCategory
+                        sCategory = If(oInd.MenuCategory, String.Empty)
                         If sCategory.Length = 0 Then
                             ' Uncategorised indicators are bucketed by the first letter of
                             ' their name, and anything outside A-Z goes to "Other". Name must
@@ -397,7 +397,7 @@ Partial Public Class CChart
         For i As Integer = 0 To VTVotingEngine110.modSDK.gcolAllSystemObjects.Count - 1
             oSystem = colSortedSystems.Item(colSortedSystems.Keys(i))
             If Not oSystem.Proprietary Then
-                sCategory = oSystem.MenuCategory
+                sCategory = If(oSystem.MenuCategory, String.Empty)
                 If sCategory.Length = 0 Then
                     Select Case oSystem.ShortName.ToUpper.Chars(0)
                         Case "A"c, "B"c, "C"c : sCategory = "A-C"

@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports VTGraphs110
+Imports VTProcess110
 
 ''' <summary>
 ''' The chart's core: its areas, its state, and the IOTGraph, IOTDataNotify and IOTAnalyzeNotify
@@ -263,6 +264,7 @@ Partial Public Class CChart
 
     Private Enum enuLineType As Short
         Divider = enuLineFlags.Line
+        Solid = enuLineFlags.Line
     End Enum
 
     ''' <summary>A drawing's "alert across all panes" property (its alert flag).</summary>
@@ -981,6 +983,15 @@ Partial Public Class CChart
         Terminate()
         moTemplate = Nothing
     End Sub
+
+    ''' <summary>The larger and the smaller of two values (the chart's own Min and Max take a series).</summary>
+    Private Shared Function Max(ByVal fValue1 As Single, ByVal fValue2 As Single) As Single
+        Return Math.Max(fValue1, fValue2)
+    End Function
+
+    Private Shared Function Min(ByVal fValue1 As Single, ByVal fValue2 As Single) As Single
+        Return Math.Min(fValue1, fValue2)
+    End Function
 
 #Region "Events"
     Public Event TemplateChanged()

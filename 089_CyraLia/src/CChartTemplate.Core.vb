@@ -5,6 +5,7 @@ Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports ZenveLor
 Imports VelnoMex
+Imports VTVBA110
 
 ''' <summary>
 ''' A chart template: the look of a chart (style, colours, font, the parts shown, the real-time
@@ -102,7 +103,6 @@ Partial Public Class CChartTemplate
     Private mabTargets(2) As Boolean
     Private mafTargets() As Single = New Single() {50, 100, 150}
     Private mnTargetMethod As Integer
-    Private mbPlotCycles As Boolean
     Private mbPlotCycleProjection As Boolean
     Private mbPlotWithStopLevels As Boolean
     Private mbAllCycles As Boolean = True
@@ -223,7 +223,6 @@ Partial Public Class CChartTemplate
                 mafTargets(nIndex) = .LoadData(SECTION_CHART, "TargetPercent" & nIndex, mafTargets(nIndex))
             Next
             mnTargetMethod = .LoadData(SECTION_CHART, "TargetMethod", mnTargetMethod)
-            mbPlotCycles = .LoadData(SECTION_CHART, "PlotCycles", mbPlotCycles)
             mbPlotCycleProjection = .LoadData(SECTION_CHART, "PlotCycleProjection", mbPlotCycleProjection)
             mbPlotWithStopLevels = .LoadData(SECTION_CHART, "PlotWithStopLevels", mbPlotWithStopLevels)
             mbAllCycles = .LoadData(SECTION_CHART, "AllCycles", mbAllCycles)
@@ -339,7 +338,6 @@ Partial Public Class CChartTemplate
                 .SaveData(SECTION_CHART, "TargetPercent" & nIndex, mafTargets(nIndex))
             Next
             .SaveData(SECTION_CHART, "TargetMethod", mnTargetMethod)
-            .SaveData(SECTION_CHART, "PlotCycles", mbPlotCycles)
             .SaveData(SECTION_CHART, "PlotCycleProjection", mbPlotCycleProjection)
             .SaveData(SECTION_CHART, "PlotWithStopLevels", mbPlotWithStopLevels)
             .SaveData(SECTION_CHART, "AllCycles", mbAllCycles)
@@ -399,6 +397,13 @@ Partial Public Class CChartTemplate
         oClone.mbStrategyTemplate = mbStrategyTemplate
         Return oClone
     End Function
+
+    ''' <summary>The template as it was last saved.</summary>
+    Public Sub Reset()
+        If moIni Is Nothing Then Exit Sub
+        Load(moIni)
+        mbDirty = False
+    End Sub
 
     ''' <summary>The template becomes the chart's own (custom) copy, shown as "(custom)".</summary>
     Public Sub SetToCustom()
@@ -1170,15 +1175,6 @@ Partial Public Class CChartTemplate
         Set(ByVal nValue As Integer)
             mbDirty = mbDirty Or (nValue <> mnTargetMethod)
             mnTargetMethod = nValue
-        End Set
-    End Property
-    Public Property PlotCycles() As Boolean
-        Get
-            Return mbPlotCycles
-        End Get
-        Set(ByVal bValue As Boolean)
-            mbDirty = mbDirty Or (bValue <> mbPlotCycles)
-            mbPlotCycles = bValue
         End Set
     End Property
     Public Property PlotCycleProjection() As Boolean

@@ -20,6 +20,7 @@ Public Class CChartTemplateMgr
 
     Public Enum enuTemplateCategory
         Chart
+        enuDefault = Chart
         Data
         ShapeFillAndBorder
         FillColors
@@ -27,6 +28,7 @@ Public Class CChartTemplateMgr
         GridLines
         PriceScale
         RiskRating
+        enuTrades
     End Enum
 
     ''' <summary>
@@ -37,6 +39,9 @@ Public Class CChartTemplateMgr
         EditAll
         AskMeLater
         UpdateAll
+        EditChartAsk = AskMeLater
+        EditChartCreateCustomTemplate = EditOne
+        EditChartUpdateTemplate = UpdateAll
     End Enum
 
     ''' <summary>
@@ -115,7 +120,7 @@ Public Class CChartTemplateMgr
         End Try
     End Sub
 
-    Private STRATEGY_TEMPLATE As String = "(strategy)"
+    Friend STRATEGY_TEMPLATE As String = "(strategy)"
     Private mcolTemplates As New SortedList
     Private mcolCustomTemplates As New SortedList
     Private msDefaultTemplate As String = ""

@@ -310,7 +310,7 @@ Public Class CEasySetupColumn
                             nColorIndex = oRule.ColorIndex
                             Return True
                         End If
-                        nRecCurrent = CStrategyBlockUtils.ConvertRecord(oDPRule, oDP, nRecRule, True)
+                        nRecCurrent = CStrategyBlockUtils.ConvertRecord(oDPRule, oDP, nRecRule, True, False)
                         ' The matching bar must map back onto the current series. If it does not,
                         ' the next rule is tried.
                         If nRecCurrent <> -1 Then

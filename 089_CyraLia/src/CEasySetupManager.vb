@@ -528,7 +528,7 @@ Public Class CEasySetupManager
                 End Try
             End If
             Try
-                CopyDirectory(msPath, True, sBackupDirectory, False, False, enuOverwriteMode.Automatic)
+                CopyDirectory(msPath, True, sBackupDirectory, False, False, enuOverwriteMode.enuAlwaysOverwrite)
             Catch ex As Exception
                 Log("Couldn't copy the files to the backup dir {0}->{1} - {2}.", msPath, sBackupDirectory, ex.Message)
             End Try
@@ -567,7 +567,7 @@ Public Class CEasySetupManager
                 End Try
             End If
             Try
-                CopyDirectory(msPath, True, sBackupDirectory, False, False, enuOverwriteMode.Automatic)
+                CopyDirectory(msPath, True, sBackupDirectory, False, False, enuOverwriteMode.enuAlwaysOverwrite)
             Catch ex As Exception
                 Log("Couldn't copy the files to the backup dir {0}->{1} - {2}.", msPath, sBackupDirectory, ex.Message)
             End Try

@@ -768,7 +768,7 @@ Public Class CTesting
                 ' Extensive test
                 For lStartDataset = 0 To 500 Step lStep
 
-                    oTestOT.CreateDataSet(lID, oDP, lStartDataset, enuPeriodicity.enuPeriodDaily, 1, True)
+                    oTestOT.CreateDataSet(lID, CType(oDP, IOTDP), lStartDataset, enuPeriodicity.enuPeriodDaily, 1, True)
 
                     'Transform should return the correct result!
                     bStatus = oMeasure.Transform(oDP, oIndiLib, oDP.NumRec - 1, True, Now, fMinValue, fMaxValue) _
@@ -819,7 +819,7 @@ Public Class CTesting
 
                 lNumTests = lNumTests + 1
                 'dataset creation and plotting
-                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
+                oTestOT.CreateDataSet(lID, CType(oDP, IOTDP), 500, enuPeriodicity.enuPeriodDaily, 1, True)
                 ' Results are thrown away here; only an exception would end the test.
                 For lStartDataset = 0 To oDP.NumRec - 1
                     oMeasure.Transform(oDP, oIndiLib, lStartDataset, True, Now, fMinValue, fMaxValue)
@@ -829,10 +829,10 @@ Public Class CTesting
                 lNumTests = lNumTests + 1
                 'create the dataset by starting a new system measurement. At this point it's also
                 'enough (and necessary) to add local maxima
-                oTestOT.CreateDataSet(lID, oDP, 500, enuPeriodicity.enuPeriodDaily, 1, True)
+                oTestOT.CreateDataSet(lID, CType(oDP, IOTDP), 500, enuPeriodicity.enuPeriodDaily, 1, True)
                 'Now call plot, which fills oSystemPlot
                 For lStartDataset = 0 To oDP.NumRec - 1
-                    oDPCopy = CType(oDP.Copy(lStartDataset), CNSDPBase)
+                    oDPCopy = CType(CType(oDP, COTDPBase).Copy(lStartDataset), CNSDPBase)
                     oMeasure.Plot(oDP, oIndiLib, oSystemPlot)
                 Next lStartDataset
 

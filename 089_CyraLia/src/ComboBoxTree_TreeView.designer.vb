@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ComboBoxTree_TreeView
     Inherits System.Windows.Forms.TreeView
 

@@ -8,7 +8,6 @@ Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 Imports VelnoMex.modSignals
 Imports VTVotingEngine110
-Imports VTVotingEngine110.modTradeScopeMain
 
 Partial Public Class CChart
 	Implements IGalmeLia, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, System.IDisposable

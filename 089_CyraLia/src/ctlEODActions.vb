@@ -24,6 +24,11 @@ Friend Class ctlEODActions
         Me.InitializeComponent()
     End Sub
 
+    ''' <summary>Sets the captions now (the form that holds the panel translates it with itself).</summary>
+    Friend Sub Translate()
+        TranslateForm()
+    End Sub
+
     ''' <summary>
     ''' The date labels are left out because Initialize fills them with dates, not text.
     ''' </summary>

@@ -25,19 +25,19 @@ Imports VelnoMex
             Select Case goGlobals.RELEASE_TYPE
 
                 ' Any release type not matched here keeps the designer's text.
-                Case enuReleaseType.Alpha
+                Case enuReleaseType.ALPHARELEASE
                     ' The subtraction runs before the concatenation, since & binds looser than -.
                     ' Build 1250 with offset 1200 shows "Alpha 50".
                     lblReleaseNum.Text = "Alpha " & goGlobals.BUILD_NUMBER - goGlobals.BUILD_OFFSET & " (" & goGlobals.REVISION & ")"
-                Case enuReleaseType.Beta
+                Case enuReleaseType.BETARELEASE
                     lblReleaseNum.Text = "Beta " & goGlobals.BUILD_NUMBER - goGlobals.BUILD_OFFSET & " (" & goGlobals.REVISION & ")"
-                Case enuReleaseType.Autobuild
+                Case enuReleaseType.AUTOBUILD
                     ' Non-alpha and non-beta types show AppMinor and the revision letter instead
                     ' of a build count.
                     lblReleaseNum.Text = "AUTOBUILD " & AppMinor & goGlobals.REVISION_LETTER & " (" & goGlobals.REVISION & ")"
-                Case enuReleaseType.PreRelease
+                Case enuReleaseType.PRERELEASE
                     lblReleaseNum.Text = "Pre-Release " & AppMinor & goGlobals.REVISION_LETTER & " (" & goGlobals.REVISION & ")"
-                Case enuReleaseType.Release
+                Case enuReleaseType.OFFICIALRELEASE
                     lblReleaseNum.Text = "Release " & AppMinor & goGlobals.REVISION_LETTER & " (" & goGlobals.REVISION & ")"
 
             End Select

@@ -27,7 +27,7 @@ Public Class frmConfirmConnection
             lblConnect.Text = TL("Connect to %1?", sDataFeed)
             ' The dialog is modal, so the standard pointer is set for it and Done is called only
             ' after it closes.
-            goMouse.Pointer = MOUSE_POINTER_STANDARD
+            goMouse.Pointer = enuMousePointers.enuDefault
             Me.ShowDialog()
             goMouse.Done()
 

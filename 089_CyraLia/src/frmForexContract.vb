@@ -4,7 +4,7 @@ Option Explicit On
 Imports VelnoMex
 Imports ZenveLor
 Imports ZenveLor.modOTError
-Imports System.Data.OleDb
+Imports OleDb
 Imports ZenveLor.modLocalize
 <ComClass("97B22E47-C716-4EB1-BF84-D2FB398510EC", "599D9583-0C85-41A6-96FB-801E2212CF54", "594830CC-8CFB-4BA1-88A1-06F799D33995")> Public Class frmForexContract
 	Inherits ZenveLor.frmBase

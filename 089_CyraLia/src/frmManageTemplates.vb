@@ -20,6 +20,7 @@ Friend Class frmManageTemplates
     ''' </summary>
     Private msSettingsPath As String
     Private mnMode As enuMode
+    Private moTemplateMgr As CChartTemplateMgr
 
     ''' <summary>
     ''' The icon file is read from disk here, so a missing file makes construction fail.
@@ -112,7 +113,7 @@ Friend Class frmManageTemplates
 
     End Sub
 
-    Private Sub lstTemplates_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub lstTemplates_DoubleClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tvwTemplates.DoubleClick
 
         Dim sSourceCode As String = String.Empty
 

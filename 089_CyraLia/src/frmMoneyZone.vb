@@ -14,6 +14,8 @@ Friend Class frmMoneyZone
 
     Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
     Private Const GWL_HWNDPARENT As Short = -8
+    ''' <summary>The money zone's levels: long term, short term and current.</summary>
+    Private Const miMAX_LEVELS As Integer = 3
 
     Private Sub frmMoneyZone_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Const sFILE As String = "frmMoneyZone.frm"

@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmMsgBoxDontShowAgain
 #Region "Windows Form Designer generated code "
 	

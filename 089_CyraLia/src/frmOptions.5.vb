@@ -181,11 +181,11 @@ Partial Public Class frmOptions
         updownUpdateChainFrequency.Value = goGlobals.goIni.LoadData(INI_SECT_DATA_OPTIONS, "OptionChainUpdateFrequencyEx2", 3)
 
         Select Case goGlobals.ModelingDataUpdate
-            Case enuModelingDataUpdate.eMDU_FirstUse
+            Case enuModelingDataUpdate.enuOnFirstUse
                 optModelingDataFirstUse.Checked = True
-            Case enuModelingDataUpdate.eMDU_OnProfileOpen
+            Case enuModelingDataUpdate.enuOpenProfile
                 optModelingDataWhenOpenProfile.Checked = True
-            Case enuModelingDataUpdate.eMDU_Manual
+            Case enuModelingDataUpdate.enuManual
                 optModelingDataManual.Checked = True
             Case Else
                 ' An unrecognised update mode is shown as FirstUse.

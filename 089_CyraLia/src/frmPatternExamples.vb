@@ -858,7 +858,7 @@ Friend Class frmPatternExamples
         ' The data and analysis references for the previous symbol are released before references
         ' for the new symbol are taken.
         moData = goDataServer.GetReference(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, Nothing)
-        moData.LoadData()
+        moData.LoadData(CType(oSymbol, CSymbol).PathName, CType(oSymbol, CSymbol).PathIndex)
         moDP = moData.DPObject(mnPeriodicity, mnCompression)
 
         If Not (moAnalysis Is Nothing) Then

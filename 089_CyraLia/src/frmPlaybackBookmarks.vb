@@ -103,7 +103,7 @@ Public Class frmPlaybackBookmarks
 
 	Private Sub LoadData()
 
-		moGrid = New CGrid(tdbBookmarks, CGrid.enuMultiSelect.SimpleMulti, True)
+		moGrid = New CGrid(tdbBookmarks, CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 
 		' Each world name has its own profile database under Profiles.
 		Dim sMasterPath As String = AppPath & "\Profiles\" & goWorld.Name & ".vtp"
@@ -130,7 +130,7 @@ Public Class frmPlaybackBookmarks
 		EnableColumn(tdbBookmarks, "TimeFrame", False)
 		EnableColumn(tdbBookmarks, "Comment", False)
 
-		LoadGrid(goGlobals.goIni, tdbBookmarks, 100)
+		LoadGrid(goGlobals.goIni, tdbBookmarks, New Integer() {100})
 
 	End Sub
 

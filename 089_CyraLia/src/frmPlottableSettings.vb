@@ -17,6 +17,7 @@ Public Class frmPlottableSettings
     ' via CreateObject.
     Public Sub New()
         MyBase.New()
+        InitializeComponent()
     End Sub
 #End Region
 
@@ -81,7 +82,7 @@ Public Class frmPlottableSettings
             'copy of the settings (when, in fact, we are still pointing to the original settings).
             moCopy = CChartTemplate.ClonePlottable(moPlottable, sProgId)
 
-            ctlPlottableSettings.Initialize(moPlottable, , True, False, gcolAllIndicatorObjects)
+            ctlPlottableSettings.Initialize(moPlottable, True, True, False, gcolAllIndicatorObjects)
 
             cmdOK.Top = ctlPlottableSettings.Top + ctlPlottableSettings.Height + 4
             cmdCancel.Top = cmdOK.Top

@@ -166,7 +166,7 @@ Public Class frmServerSettings
     End Sub
 
 
-    Private Sub cmdOK_Click()
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Call goGlobals.goIni.SaveData(INI_SECT_SERVERSCANS, "Username", Me.txtUserName.Text)
         Call goGlobals.goIni.SaveData(INI_SECT_SERVERSCANS, "Password", Me.txtPassword.Text)
         Me.Close()
@@ -176,7 +176,7 @@ Public Class frmServerSettings
         mbOK = True
     End Sub
 
-    Private Sub cmdCancel_Click()
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         mbOK = False
         Me.Close()
     End Sub

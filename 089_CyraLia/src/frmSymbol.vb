@@ -502,7 +502,7 @@ Partial Public Class frmSymbol
            Dim ISOCode As String = ConvertCountryToISOCountryCode(cmbCountry.Text)
            cmbExchange.Items.Clear()
 
-           For Each exchg In CType(goTradePeriodMgr, CTradePeriodMgr).ExchangesForCountry(ISOCode)
+           For Each exchg In CType(goTradePeriodMgr, VTExchangeMgr110.CTradePeriodMgr).ExchangesForCountry(ISOCode)
                cmbExchange.Items.Add(exchg)
            Next
 

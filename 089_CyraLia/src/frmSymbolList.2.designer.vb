@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmSymbolList
     Inherits System.Windows.Forms.Form
 #Region "Windows Form Designer generated code "

@@ -36,8 +36,8 @@ Partial Public Class frmSymbolList
 	Public WithEvents txtAddGroup As System.Windows.Forms.TextBox
 	Public WithEvents txtFindProfileSymbol As System.Windows.Forms.TextBox
 	Public WithEvents txtFindSourceSymbol As System.Windows.Forms.TextBox
-	Private WithEvents mnuPopupGroups As VelnoMex.CContextMenu
-	Private WithEvents mnuAddFutures As VelnoMex.CContextMenu
+	Private WithEvents mnuPopupGroups As New VelnoMex.CContextMenu
+	Private WithEvents mnuAddFutures As New VelnoMex.CContextMenu
 	
 #Region "Form events"
 

@@ -15,7 +15,7 @@ Partial Public Class frmSymbolList
     Inherits System.Windows.Forms.Form
 
 
-    Private WithEvents mnuPopupDataSources As VelnoMex.CContextMenu
+    Private WithEvents mnuPopupDataSources As New VelnoMex.CContextMenu
 
     Public Function ShowForm() As Boolean
         Dim eResult As System.Windows.Forms.DialogResult
@@ -54,7 +54,7 @@ Partial Public Class frmSymbolList
         End Set
     End Property
 
-    Public Sub frmSymbolList_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub frmSymbolList_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -159,7 +159,7 @@ Partial Public Class frmSymbolList
         Return False
     End Function
 
-    Public Sub frmSymbolList_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub frmSymbolList_Resize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Resize
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -194,7 +194,7 @@ Partial Public Class frmSymbolList
         End Try
     End Sub
 
-    Public Sub frmSymbolList_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs)
+    Public Sub frmSymbolList_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -223,7 +223,7 @@ Partial Public Class frmSymbolList
         End Try
     End Sub
 
-    Public Sub frmSymbolList_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub frmSymbolList_Closed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Closed
         Dim sNativeInfo As String = String.Empty
 
         Try

@@ -10,7 +10,6 @@ Imports VelnoMex.modDBUtils
 Imports VelnoMex.modUtility
 Imports VelnoMex.modUtilityMain
 Imports VelnoMex.modGlobals
-Imports VTVotingEngine110.modMain
 
 Partial Public Class frmSymbolList
 	Inherits System.Windows.Forms.Form

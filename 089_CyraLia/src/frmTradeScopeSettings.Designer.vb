@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmTradeScopeSettings
     Inherits ZenveLor.frmBase
     'Form overrides dispose to clean up the component list.

@@ -4,7 +4,7 @@ Imports ZenveLor.modMain
 Public Class frmTradeScopeSettings
     Inherits ZenveLor.frmBase
 
-    Private WithEvents ctlTradeScopeSettings1 As ctlTradeScopeSettings
+    Private WithEvents ctlTradeScopeSettings1 As New ctlTradeScopeSettings
     Private WithEvents moTemplate As CChartTemplate
 
 

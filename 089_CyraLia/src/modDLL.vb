@@ -1,4 +1,5 @@
 Public Module modDLL
+    Public Const GWL_HWNDPARENT As Integer = -8
     ''' <summary>
     ''' Handles are declared as Integer here, so callers holding an IntPtr must convert it first.
     ''' </summary>

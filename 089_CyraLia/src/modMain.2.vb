@@ -53,7 +53,8 @@ Module modMain
     Friend goSecurity As CSecurity
     Friend glChartCounter As Integer
     Friend goChartTemplateMgr As CChartTemplateMgr
-    Friend gbDebug As Boolean
+    ''' <summary>The trade scope manager (084's own reference is Friend to it); the start sets both.</summary>
+    Friend goTradeScopeMgr As VTVotingEngine110.CTradeScopeManager
 
     Friend mfrmPatternExamples As frmPatternExamples
 

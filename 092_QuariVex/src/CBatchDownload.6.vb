@@ -51,7 +51,7 @@ Partial Public Class CBatchDownload
             sl = Nothing
             ' Read again for each correction file, so the Pre/Post split uses the database's last
             ' date at the time that file is handled.
-            dLastDate = goDBCD("US", nSymbolType).Date
+            dLastDate = goDBCD.LastHistDate("US", nSymbolType).Date
             ' Get the corrections in the correction files that would apply to data in the quote database (in the "CD" database)
             goDBUpdates.LoadCorrections("US", nSymbolType, False, asFiles(nF).dFileDate, _
                                         False, sl)

@@ -34,14 +34,14 @@ Partial Public Class CBatchDownload
     Private Class CASyncStateDownloadDalriza
         Inherits CNSAsyncResult
 
-        Private mnSymbolType As ZenveLor.enuSymbolType
+        Friend mnSymbolType As ZenveLor.enuSymbolType
         Private moGateConn As CGatewayConn
         Private moDistrConn As CDistributionConn
         Private moResult As CDistributionConn.CDownloadQuoteFilesResult
         Private mnStatus As enuTransferStatus
         Private msDownloadPath As String
-        Private mdProgressFraction As Double
-        Private mnProgressInitial As Integer
+        Friend mdProgressFraction As Double
+        Friend mnProgressInitial As Integer
 
         ''' <summary>Download</summary>
         Public Sub New(ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal oGateConn As CGatewayConn, ByVal oDistrConn As CDistributionConn, _
@@ -391,7 +391,7 @@ Partial Public Class CBatchDownload
         Dim dbs As dao.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol],[Country],[Exchange],[Type] FROM [FocusList]", dao.RecordsetTypeEnum.dbOpenForwardOnly, dao.RecordsetOptionEnum.dbReadOnly)
         Try
             While Not dbs.EOF
-                Dim tSym As New ZenveLor.TypeSymbol(CStr(dbs.Fields("Symbol").Value), CStr(dbs.Fields("Country").Value), CStr(dbs.Fields("Exchange").Value), CType(CInt(dbs.Fields("Type").Value), ZenveLor.enuSymbolType))
+                Dim tSym As New TypeSymbol(CStr(dbs.Fields("Symbol").Value), CStr(dbs.Fields("Country").Value), CStr(dbs.Fields("Exchange").Value), CType(CInt(dbs.Fields("Type").Value), ZenveLor.enuSymbolType))
                 Dim dtNow As Date = Now()
                 ' Within 10 days of the last update, symbols already downloaded are skipped. Older
                 ' than that, every row gets a history request.

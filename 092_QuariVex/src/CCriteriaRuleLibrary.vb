@@ -136,7 +136,7 @@ Public Class CCriteriaRuleLibrary
                 With oCriteriaRule
                     ' The formula text can differ from the rule's own RuleText. CloneRule passes
                     ' the original rule's text here.
-                    oNamedFormula = New CNamedFormula(.Name, sFormulaText, .Description, .IsEditable, .IsDeletable, .IsClonable, .IsTechnicalRule)
+                    oNamedFormula = New CNamedFormula("", .Name, sFormulaText, .Description, "") : oNamedFormula.IsEditable = .IsEditable : oNamedFormula.IsDeletable = .IsDeletable : oNamedFormula.IsClonable = .IsClonable : oNamedFormula.IsTechnical = .IsTechnicalRule
                     ' An existing formula with the same name is left as it is, so its text is not
                     ' replaced by sFormulaText.
                     If Not moNamedFormulaMgr.NameExists(.Name) Then moNamedFormulaMgr.AddNamedFormula(oNamedFormula)
@@ -544,7 +544,7 @@ Public Class CCriteriaRuleLibrary
             Dim sNativeStack As String = String.Empty
             Try
 
-                Dim oRS As System.Data.OleDb.OleDbDataReader
+                Dim oRS As OleDb.OleDbDataReader
 
                 Dim oCriteriaRule As CCriteriaRule
                 Dim i As Integer
@@ -603,7 +603,7 @@ Public Class CCriteriaRuleLibrary
 
                                 ' Add the User Defined Function (NamedFormula) to the NamedFormulaMgr
                                 With oCriteriaRule
-                                    oNamedFormula = New CNamedFormula(.Name, .RuleText, .Description, .IsEditable, .IsDeletable, .IsClonable, .IsTechnicalRule)
+                                    oNamedFormula = New CNamedFormula("", .Name, .RuleText, .Description, "") : oNamedFormula.IsEditable = .IsEditable : oNamedFormula.IsDeletable = .IsDeletable : oNamedFormula.IsClonable = .IsClonable : oNamedFormula.IsTechnical = .IsTechnicalRule
                                     If Not moNamedFormulaMgr.NameExists(.Name) Then
                                         moNamedFormulaMgr.AddNamedFormula(oNamedFormula)
                                     End If

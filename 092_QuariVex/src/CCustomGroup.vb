@@ -14,7 +14,7 @@ Public Class CCustomGroup
     Private msName As String
     Private msFileName As String
 
-    Private mcolSymbols As SortedList
+    Private mcolSymbols As New SortedList
 
     Public Overloads Sub Initialize(ByVal sPath As String, ByVal sSymbol As String, ByVal sName As String)
 
@@ -237,6 +237,8 @@ Public Class CCustomGroup
             ' This overwrites the whole file, and it still creates an empty file when the list is
             ' empty. Lines come out in key order, not in the order they were added.
             oSW = New System.IO.StreamWriter(msFileName)
+            ' A line a symbol, ended as Load splits them (CR LF on every system).
+            oSW.NewLine = vbCrLf
             Dim FileWriter = oSW
             Try
                 For Each oSymbol In mcolSymbols.Values

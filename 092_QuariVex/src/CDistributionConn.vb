@@ -790,7 +790,7 @@ Public Class CDistributionConn
         oQueryPacket.SetDate(1, Now)
         Try
             moConnection.QueueOutput(oQueryPacket)
-            moConnection.PeekInput(TimeSpan.FromSeconds(10), oResult)
+            PeekInput(moConnection, TimeSpan.FromSeconds(10), oResult)
 
             If oResult IsNot Nothing AndAlso oResult.Type = modCommDataFeed.enuDataCommand.enuNoop Then moConnection.Consume(oResult.Length)
 
@@ -1548,6 +1548,21 @@ Public Class CDistributionConn
         Finally
             moSyncLock.ReleaseWriterLock()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the next packet and leaves it buffered (the connection's own peek is internal to
+    ''' its library).
+    ''' </summary>
+    Private Shared Sub PeekInput(ByVal oConn As CConnection, ByVal nTimeout As TimeSpan, ByRef oInput As CBinaryData)
+        Dim dStart As Date = Now
+        oInput = Nothing
+        Do While Not oConn.HasPendingCommData
+            If Not oConn.Connected Then Throw New CNSException(enuNSError.enuServerDisconnect, "Disconnected from server.")
+            If nTimeout < Now.Subtract(dStart) Then Throw New CNSException(enuNSError.enuTimeout, "Socket read timeout.")
+            oConn.AcceptInput(10000)
+        Loop
+        oConn.GetInput(oInput, False)
     End Sub
 
     Private Function GetException(ByVal e As Exception) As Exception

@@ -15,9 +15,9 @@ Partial Public Class CEODNSData
     Private mnNumLoginRetries As Integer
     Private mbGenerateRunTimeErrors As Boolean
 
-    Private moGateConn As CGatewayConn
+    Private moGateConn As New CGatewayConn
     Private moLoginResult As CGatewayConn.CLoginResult
-    Private moDistrConn As CDistributionConn
+    Private moDistrConn As New CDistributionConn
     Private mbConnected As Boolean
     Private masDistrServers() As String = New String() {}
     Private manDistrPorts() As Integer = New Integer() {}

@@ -81,7 +81,7 @@ Partial Public Class CFileDatabase
         Next nType
     End Sub
 
-    Public Function IsDatabaseInstalled(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bFromCD As Boolean) As Boolean
+    Public Function IsDatabaseInstalled(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, Optional ByVal bFromCD As Boolean = False) As Boolean
         Return IsDatabaseInstalled(msRootPath, sCountry, nSymbolType, bFromCD)
     End Function
 
@@ -360,7 +360,7 @@ Partial Public Class CFileDatabase
         End Try
     End Sub
 
-    Public Function LoadQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listQuotes As SortedList) As Boolean
+    Public Overloads Function LoadQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listQuotes As SortedList) As Boolean
 
         ' A missing file yields an empty list rather than Nothing, so callers can enumerate the
         ' result even when False is returned.
@@ -398,7 +398,7 @@ Partial Public Class CFileDatabase
 
     End Function
 
-    Public Sub SaveQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
+    Public Overloads Sub SaveQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
         Dim ePriceType As enuPriceType
         Dim nSize As Integer
         Dim tempStream As System.IO.MemoryStream
@@ -448,7 +448,7 @@ Partial Public Class CFileDatabase
     ''' Writes straight to sFile with FileMode.Create, truncating it, without the TMP file or lock
     ''' used by the country and date overload.
     ''' </summary>
-    Public Sub SaveQuotes(ByVal sFile As String, ByVal nPriceType As enuPriceType, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
+    Public Overloads Sub SaveQuotes(ByVal sFile As String, ByVal nPriceType As enuPriceType, ByVal bTimeStamps As Boolean, ByVal listQuotes As SortedList)
         Dim nSize As Integer = listQuotes.Count * (TypeQuote.Size(nPriceType) + 4)
         If bTimeStamps Then nSize = nSize + listQuotes.Count * Len(CDbl(0))
         Dim tempStream As System.IO.MemoryStream = New System.IO.MemoryStream(nSize)
@@ -464,7 +464,7 @@ Partial Public Class CFileDatabase
         End Try
     End Sub
 
-    Public Sub UpdateQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newQuotes As SortedList)
+    Public Overloads Sub UpdateQuotes(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newQuotes As SortedList)
         Dim ePriceType As enuPriceType
         Dim tempStream As System.IO.MemoryStream
         Dim fileQuotesBuffer As FileStream
@@ -629,7 +629,7 @@ Partial Public Class CFileDatabase
     End Sub
 
 
-    Public Function LoadCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
+    Public Overloads Function LoadCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
 
         ' A missing file yields an empty list and False.
         If Not CorrectionsExists(sCountry, nType, bCacheCorr, dDate) Then
@@ -664,7 +664,7 @@ Partial Public Class CFileDatabase
 
     End Function
 
-    Public Sub SaveCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
+    Public Overloads Sub SaveCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
         Dim ePriceType As enuPriceType
         Dim nSize As Integer
         Dim tempStream As System.IO.MemoryStream
@@ -705,7 +705,7 @@ Partial Public Class CFileDatabase
     ''' <summary>
     ''' Writes straight to sFile with FileMode.Create, truncating it, without the TMP file or lock.
     ''' </summary>
-    Public Sub SaveCorrections(ByVal sFile As String, ByVal nPriceType As enuPriceType, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
+    Public Overloads Sub SaveCorrections(ByVal sFile As String, ByVal nPriceType As enuPriceType, ByVal bTimeStamps As Boolean, ByVal listCorrections As SortedList)
         Dim nSize As Integer = TypeCorrectionsHeader.Size + listCorrections.Count * (TypeCorrection.Size(nPriceType, bTimeStamps) + 8)
         ' Adds another Double per entry when timestamps are on; this only enlarges the initial
         ' capacity, not the data written.

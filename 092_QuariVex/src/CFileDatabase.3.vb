@@ -22,7 +22,7 @@ Partial Public Class CFileDatabase
   ' 
   ' Purpose:   Update corrections
   ' --------------------------------------------------------------------------------
-  Public Sub UpdateCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+  Public Overloads Sub UpdateCorrections(ByVal sCountry As String, ByVal nType As enuSymbolType, _
 ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, ByVal newCorrections As SortedList)
     Dim sFileName As String
     Dim oFile As FileStream
@@ -100,7 +100,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
   '   I wiil update the file for each symbol...I may need to save the data in a 
   '   temp file once a country
   ' --------------------------------------------------------------------------------
-  Public Sub UpdateCorrections(ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, _
+  Public Overloads Sub UpdateCorrections(ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, _
   ByVal oCorrections As System.Collections.Generic.SortedList(Of String, CSymbolCorrection))
     Dim transactionCorr As New SortedList
     ' Starting at -1 makes the first correction count as a new group, for any real type other
@@ -341,7 +341,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
   ' 
   ' Purpose:   Start retrieval of a dividends
   ' --------------------------------------------------------------------------------
-  Public Function LoadSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+  Public Overloads Function LoadSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, _
  ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean, _
  ByRef bTimeStamps As Boolean, ByRef listSplits As SortedList) As Boolean
 
@@ -385,7 +385,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
   ' 
   ' Purpose:   Save the splits into a file
   ' --------------------------------------------------------------------------------
-  Public Sub SaveSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, _
+  Public Overloads Sub SaveSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date, _
    ByVal bArchive As Boolean, ByVal bDividends As Boolean, ByVal bTimeStamps As Boolean, _
    ByVal listSplits As SortedList)
 
@@ -453,7 +453,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
   '   I wiil update the file for each symbol...I may need to save the data in a 
   '   temp file once a country
   ' --------------------------------------------------------------------------------
-  Public Sub UpdateSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, _
+  Public Overloads Sub UpdateSplits(ByVal sCountry As String, ByVal nType As enuSymbolType, _
    ByVal dDate As Date, ByVal bArchive As Boolean, ByVal bDividends As Boolean, _
    ByVal bTimeStamps As Boolean, ByVal newSplits As SortedList)
 

@@ -548,7 +548,7 @@ Partial Public Class CFileDatabase
 		DeleteHistory(tSymbol, False, False)
 	End Sub
 	
-	Public Function DeleteHistory(ByVal tSymbol As TypeSymbol, ByVal bBackupOriginal As Boolean, ByVal bForceBackup As Boolean) As Boolean
+	Public Function DeleteHistory(ByVal tSymbol As TypeSymbol, Optional ByVal bBackupOriginal As Boolean = False, Optional ByVal bForceBackup As Boolean = False) As Boolean
 		
 		Dim sHistFile As String
 		
@@ -565,7 +565,7 @@ Partial Public Class CFileDatabase
 		
 	End Function
 	
-	Public Function BackupHistory(ByVal tSymbol As TypeSymbol, ByVal bForceBackup As Boolean) As Boolean
+	Public Function BackupHistory(ByVal tSymbol As TypeSymbol, Optional ByVal bForceBackup As Boolean = False) As Boolean
 		
 		Dim sHistFile As String
 		Dim sBackupFile As String

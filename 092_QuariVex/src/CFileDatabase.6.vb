@@ -734,7 +734,7 @@ Partial Public Class CFileDatabase
     ''' <param name="dDate">Date when corporate action occured.</param>
     ''' <param name="oRow">Record with data for file.</param>
     ''' <param name="sExceptColumns">Column names to ignore.</param>
-    Public Sub SaveCorporateActionsRecord(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date,
+    Public Overloads Sub SaveCorporateActionsRecord(ByVal sCountry As String, ByVal nType As enuSymbolType, ByVal dDate As Date,
                                           ByVal oRow As DataRow, ByVal sExceptColumns As String)
         Dim oFileWriter As StreamWriter, sTmpFileName As String, sFileName As String
 

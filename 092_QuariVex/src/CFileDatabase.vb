@@ -1,4 +1,4 @@
-Option Strict Off
+﻿Option Strict Off
 Option Explicit On
 
 Imports System.IO
@@ -59,32 +59,24 @@ Partial Public Class CFileDatabase
 	Public Shared MACHINE_SEPARATOR As Char = ":"
 
 	''' <summary>
-	''' lpReturnedString must be a preallocated buffer of at least nSize characters. The result is
-	''' the number of characters copied.
+	''' kernel32's INI functions through their stand-in (stubs/kernel32): the answer is written into
+	''' the pre-filled buffer string, and the result is the number of characters copied.
 	''' </summary>
-	Private Declare Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" ( _
-	  ByVal sSection As String, _
-	  ByVal sItem As String, _
-	  ByVal sDefault As String, _
-	  ByVal lpReturnedString As String, _
-	  ByVal nSize As Integer, _
-	  ByVal lpFileName As String) As Integer
+	Private Shared Function GPPS(ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+		Return Kernel32.PrivateProfile.GetPrivateProfileStringA(sSection, sItem, sDefault, lpReturnedString, nSize, lpFileName)
+	End Function
 
-	Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" ( _
-	  ByVal sSection As String, _
-	  ByVal sItem As String, _
-	  ByVal sValue As String, _
-	  ByVal sFileName As String) As Integer
+	Private Shared Function WPPS(ByVal sSection As String, ByVal sItem As String, ByVal sValue As String, ByVal sFileName As String) As Integer
+		Return Kernel32.PrivateProfile.WritePrivateProfileStringA(sSection, sItem, sValue, sFileName)
+	End Function
 
 	''' <summary>
-	''' This second declaration of the same export takes the value as an Integer. Passing 0 sends a
-	''' null value pointer, and Windows then deletes the entry instead of writing it.
+	''' Takes the value as an Integer: 0 deletes the entry instead of writing it, as a null value
+	''' pointer did with WritePrivateProfileString.
 	''' </summary>
-	Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" ( _
-	  ByVal sSection As String, _
-	  ByVal sItem As String, _
-	  ByVal nValue As Integer, _
-	  ByVal sFileName As String) As Integer
+	Private Shared Function WPPS(ByVal sSection As String, ByVal sItem As String, ByVal nValue As Integer, ByVal sFileName As String) As Integer
+		Return Kernel32.PrivateProfile.WritePrivateProfileStringA(sSection, sItem, If(nValue = 0, Nothing, nValue.ToString()), sFileName)
+	End Function
 
 
 	Private msRootPath As String

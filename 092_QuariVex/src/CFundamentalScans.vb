@@ -1,9 +1,9 @@
-Imports ZenveLor
+﻿Imports ZenveLor
 Imports QuariVex.modPrilaVikMain
 Imports QuariVex.modPrilaVikStorage
 Imports ZenveLor.modOTError
 Imports VelnoMex.modDBUtils
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Runtime.InteropServices
 
 ''' <summary>
@@ -14,7 +14,7 @@ Imports System.Runtime.InteropServices
 Public Class CFundamentalScans
     Private mbInitialized As Boolean
     Private mnSymbolType As enuSymbolType
-    Private msFundamentalCriteriaTable As String
+    Private msFundamentalCriteriaTable As String = "FundamentalCriteria"
     Private matFields() As TypeOmniField
     Private mnNumFields As Integer
 
@@ -273,6 +273,13 @@ Public Class CFundamentalScans
         Dim sWhere As String = String.Format("SELECT * FROM {0} ", sTable)
         Dim dtIndGroups As DataTable = goSymbolListManager.DBSystemLists.GetDataTable(sWhere, sTable)
 
+        ' Each level starts empty, its name array sized for every row (trimmed below).
+        maIndSectorID = New ArrayList
+        maIndGroupID = New ArrayList
+        maIndSubGroupID = New ArrayList
+        ReDim maIndSectorName(dtIndGroups.Rows.Count)
+        ReDim maIndGroupName(dtIndGroups.Rows.Count)
+        ReDim maIndSubGroupName(dtIndGroups.Rows.Count)
 
         For n = 0 To dtIndGroups.Rows.Count - 1
             nGroupID = CInt(dtIndGroups.Rows(n)("GroupID"))

@@ -102,7 +102,7 @@ Public Class COmniDataConnection
        ''' </summary>
        Private Sub GetDistributionServer(ByRef sServerAddress As String, ByRef nPort As Integer, ByRef nCookie As Integer)
 
-           Dim loODD As CEODNSData = CType(goOmniDataDownload, VelnoMex.CEODNSData)
+           Dim loODD As CEODNSData = CType(goOmniDataDownload, CEODNSData)
 
            If loODD.NumDistributionServers = 0 Then
                Throw New Exception("OmniData distribution server not available.")

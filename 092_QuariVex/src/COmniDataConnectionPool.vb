@@ -52,7 +52,7 @@ Public Class COmniDataConnectionPool
 
         Try
 
-            With CType(goOmniDataDownload, VelnoMex.CEODNSData)
+            With CType(goOmniDataDownload, CEODNSData)
 
                 msUser = .User
                 msPassword = .Password

@@ -826,7 +826,7 @@ Public MustInherit Class COmniDatabase
     Private Function DateFormatToUS(ByVal dDate As Date) As String
         Dim sData As String
 
-        sData = Format(Month(dDate), "00") & "/" & Format(Day(dDate), "00") & "/" & Format(Year(dDate), "0000")
+        sData = Format(Month(dDate), "00") & "/" & Format(dDate.Day, "00") & "/" & Format(Year(dDate), "0000")
 
         ' Same output as ServerDateFormatToUS, because comparing TimeOfDay with TimeSpan.Zero
         ' is equivalent to the ticks test there.

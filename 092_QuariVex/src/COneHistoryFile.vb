@@ -949,6 +949,14 @@ Public Class COneHistoryFile
     ''' #1/1/1900# is the "nothing cached" date. EndDate returns it when there is no file, and
     ''' LoadHistory treats any date up to it as a request for the whole series.
     ''' </summary>
+    ''' <summary>
+    ''' The cache of the country's symbols of the type under the data root sPath, holding up to
+    ''' nMaxNumBars bars a symbol.
+    ''' </summary>
+    Public Sub New(ByVal sPath As String, ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal nMaxNumBars As Integer)
+        CommonConstruct(sPath, sCountry, nSymbolType, nMaxNumBars)
+    End Sub
+
     Public Sub CommonConstruct(ByVal sPath As String, _
         ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, _
         ByVal nMaxNumBars As Integer)
@@ -962,6 +970,8 @@ Public Class COneHistoryFile
             If Not Directory.Exists(sDataPath) Then Directory.CreateDirectory(sDataPath)
 
             msListSQL = String.Format("[Type] IN ({0},{1},{2})", 1, 2, 3)
+            ' The cache file of the type, beside the country's symbols database: Stocks.osd.
+            msFileName = sDataPath & gsBACKSLASH & GetCacheFileName(nSymbolType)
             msCountry = sCountry
             mnSymbolType = nSymbolType
             mnMaxNumBars = nMaxNumBars
@@ -3020,7 +3030,7 @@ AddSymbol:
             End If
 
             With Me
-                nCorrupted = .CheckSymbolData(goDBCD(tSymbol.sCountry, tSymbol.nType).Date, tSymbol, _
+                nCorrupted = .CheckSymbolData(goDBCD.LastHistDate(tSymbol.sCountry, tSymbol.nType).Date, tSymbol, _
                     nNumBars, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, sDescription)
             End With
 

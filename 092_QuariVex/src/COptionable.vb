@@ -954,12 +954,12 @@ Public Class COptionable
          If BuildHistoricalContract( _
                bCall:=bCall, _
                bITM:=bITM, _
-               nOffsetToCurrentExpDate:=nOffsetToCurrentExpDate, _
-               nStrikePriceOffset:=nOffset, _
+               nOffsetToCurrentMonth:=nOffsetToCurrentExpDate, _
+               nInTheMoney:=nOffset, _
                nMonthIncrement:=nMonthIncrement, _
                fStockPrice:=fStockPrice, _
-               dExpirationDate:=dDate, _
-               sUnderlyerSymbol:=sUnderlyerSymbol, _
+               dDate:=dDate, _
+               sUnderlerSymbol:=sUnderlyerSymbol, _
                oContract:=oBaseContract) Then
             ' The contract is registered in the historical chain before it is returned, so
             ' GetHistOptionContract can find it by symbol later.

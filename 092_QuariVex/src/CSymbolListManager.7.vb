@@ -500,7 +500,7 @@ Partial Public Class CSymbolListManager
 		
 		'Get the list of fields related to the current database type
 		
-		dtListFields = DBSystemLists.Connection.GetOleDbSchemaTable(System.Data.OleDb.OleDbSchemaGuid.Columns, oColumnRestrictions)
+		dtListFields = DBSystemLists.Connection.GetOleDbSchemaTable(Global.OleDb.OleDbSchemaGuid.Columns, oColumnRestrictions)
 		
 		For	Each oRow In dtListFields.Rows
 			

@@ -39,6 +39,9 @@ Public Class CTechnicalScans
 
     Public Sub New(ByVal nSymbolType As ZenveLor.enuSymbolType)
         mnSymbolType = nSymbolType
+        ' The script IDE's folder of the scan lists (CIDE compiles a list's folder there as the
+        ' list's project); the formulas are written in a folder a list.
+        msVBAPath = VelnoMex.modAppUtils.UserAppPath & "\VBA\Lists"
     End Sub
 
 #Region "Public Methods"

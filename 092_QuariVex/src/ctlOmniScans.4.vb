@@ -659,7 +659,7 @@ Partial Public Class ctlOmniScans
 
     End Sub
 
-    Private Sub grpCriteriaRules_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub grpCriteriaRules_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles grpCriteriaRules.Resize
         Const ThisMethod As String = "ctlOmniScans.grpCriteriaRules_Resize"
         Dim sCaption As String = String.Empty
 

@@ -244,7 +244,7 @@ Partial Public Class ctlOmniScans
                 ' Resetting DialogResult to None cancels the close that the OK button would
                 ' otherwise cause, so Yes keeps the editor open.
                 If answer = MsgBoxResult.Yes Then
-                    mfrmTechFormulaEditor.DialogResult = DialogResult.None
+                    mfrmTechFormulaEditor.DialogResult = System.Windows.Forms.DialogResult.None
                 Else
                     mfrmTechFormulaEditor.Close()
                 End If
@@ -301,7 +301,7 @@ Partial Public Class ctlOmniScans
             mfrmSaveAsDlg.Initialize(mgr.GetDefaultName("NewCriteria"), _
                                      mgr.GetAllNames)
             mfrmSaveAsDlg.AddValidationSettings(mgr.ValidationPattern, "The new name must consist of one letter followed by alphanumeric characters (no spaces).")
-            If mfrmSaveAsDlg.ShowDialog = DialogResult.OK Then
+            If mfrmSaveAsDlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 oSelectedRule.Name = mfrmSaveAsDlg.SelectedName
                 oSelectedRule.RuleText = mfrmSaveAsDlg.SelectedName & "()"
                 Dim currentRule As CCriteriaRule = mx.GetRuleByName(mfrmSaveAsDlg.SelectedName)

@@ -101,7 +101,7 @@ Partial Public Class frmCustomGroupSettings
 
       ' Symbols also reject the apostrophe. The group name check below does not.
       If Not _
-        ValidFileName(Me.txtSymbol.Text.Trim, , Nothing) _
+        ValidFileName(Me.txtSymbol.Text.Trim, "", Nothing) _
         OrElse (txtSymbol.Text.IndexOf("'"c) >= 0) Then
         MsgBox(TL("Please enter a valid group symbol. Group symbols cannot contain the following characters: \/:?*""<>|'"), _
         MsgBoxStyle.Exclamation, TL("Invalid Group Symbol"))
@@ -132,7 +132,7 @@ Partial Public Class frmCustomGroupSettings
         Exit Sub
       End If
 
-      If Not modAppUtils.ValidFileName(Me.txtName.Text.Trim) Then
+      If Not modAppUtils.ValidFileName(Me.txtName.Text.Trim, "", Nothing) Then
         MsgBox(TL("Please enter a valid group name. Group names cannot contain the following characters: \/:?*""<>|"), _
         MsgBoxStyle.Exclamation, TL("Invalid Group Name"))
         Me.txtName.Focus()

@@ -119,7 +119,7 @@ Public Class frmGroupTraderSettings
 
     End Sub
 
-    Private Sub frmGroupTraderSettings_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmGroupTraderSettings_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         Dim sEH As String = String.Empty
 

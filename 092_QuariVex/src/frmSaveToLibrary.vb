@@ -81,7 +81,7 @@ Public Class frmSaveToLibrary
         End Try
     End Sub
 
-    Private Sub frmSaveToLibrary_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmSaveToLibrary_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         Const sPROC As String = "frmSaveToLibrary_Activated"
 
         Dim sNATIVE_ERR As String = String.Empty

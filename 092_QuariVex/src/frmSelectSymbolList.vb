@@ -359,7 +359,7 @@ Partial Public Class frmSelectSymbolList
         End Try
     End Sub
 
-    Private Sub frmSelectSymbolList_Closing(ByVal sender As Object, ByVal e As CancelEventArgs)
+    Private Sub frmSelectSymbolList_Closing(ByVal sender As Object, ByVal e As CancelEventArgs) Handles Me.Closing
         Dim sNativeErrorInfo As String = String.Empty
 
         Dim oIni As CIni
@@ -392,7 +392,7 @@ Partial Public Class frmSelectSymbolList
         Me.ToolTip1.SetToolTip(lvSymbolLists, TL("Select one or more Lists to add to the Starting Population."))
     End Sub
 
-    Private Sub frmSelectSymbolList_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmSelectSymbolList_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         Dim sNativeErrorInfo As String = String.Empty
 
         Try

@@ -78,7 +78,7 @@ Public Class frmTechFormulaEditor
 
 #Region "Form Methods"
 
-    Private Sub frmTechFormulaEditor_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmTechFormulaEditor_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
         Dim sNativeErrInfo As String
 

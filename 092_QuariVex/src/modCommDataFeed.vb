@@ -38,6 +38,16 @@ Public Module modCommDataFeed
         enuMultiQuote '18	//Request quotes for multiple symbols
         enuOptionChain '19	//Request option chain
         enuOptionableHistory '20
+        ''' <summary>
+        ''' The distribution server's session: the logon (as the gateway's login packet), the
+        ''' logout, the keep-alive query and its answer. A refused request is answered with the
+        ''' connection layer's error packet (1: error code, 2: description).
+        ''' </summary>
+        enuLogon '21
+        enuLogout '22
+        enuQuery '23
+        enuNoop '24
+        enuReply = 1
     End Enum
 
     ' 97

@@ -82,6 +82,10 @@ Public Module modDataGlobal
             goDBUpdates = New CFileDatabase
             goDBUpdates.Initialize(gsRootPath & "\Updates", GlobalCountry, False, False, bNeedSub, False, False)
 
+            ' The scans' history cache of the stocks (the last ONEFILE_MAX_BARS bars of each), which
+            ' the batch download updates and the technical scans read.
+            goOneHistoryFile = New COneHistoryFile(gsRootPath, ksSHADOW_COUNTRY, ZenveLor.enuSymbolType.enuSymbolTypeStock, ONEFILE_MAX_BARS)
+
             Call InitializeVendorUtils()
             moListCachedTypes = New SortedList
             mbInitialized = True
@@ -727,7 +731,7 @@ Public Module modDataGlobal
             Dim atDestBars() As TypeBar
 
             If goDBCD.IsDatabaseInstalled(tSymbol.sCountry, tSymbol.nType, False) Then
-                dHistEndDate = goDBCD(tSymbol.sCountry, tSymbol.nType).Date
+                dHistEndDate = goDBCD.LastHistDate(tSymbol.sCountry, tSymbol.nType).Date
                 nLastBar = FindBar(atBars, nNumBars, dHistEndDate, False)
             End If
 

@@ -1,4 +1,4 @@
-Option Strict Off
+﻿Option Strict Off
 Option Explicit On
 
 Imports ZenveLor
@@ -22,9 +22,22 @@ Public Module modGeneral
     ''' Declared Ansi, so strings are marshalled as single-byte text. The ByVal String buffer passed
     ''' as lpReturnedString receives the result in place.
     ''' </summary>
-    Private Declare Ansi Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Private Declare Ansi Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sValue As String, ByVal sFileName As String) As Integer
-    Private Declare Ansi Function GPPI Lib "kernel32" Alias "GetPrivateProfileIntA" (ByVal sSection As String, ByVal sItem As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer
+    Private Function GPPS(ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+        Return Kernel32.PrivateProfile.GetPrivateProfileStringA(sSection, sItem, sDefault, lpReturnedString, nSize, lpFileName)
+    End Function
+    Private Function WPPS(ByVal sSection As String, ByVal sItem As String, ByVal sValue As String, ByVal sFileName As String) As Integer
+        Return Kernel32.PrivateProfile.WritePrivateProfileStringA(sSection, sItem, sValue, sFileName)
+    End Function
+    ''' <summary>
+    ''' The number at the start of the item's value, as GetPrivateProfileInt reads it; nDefault when
+    ''' the item is missing.
+    ''' </summary>
+    Private Function GPPI(ByVal sSection As String, ByVal sItem As String, ByVal nDefault As Integer, ByVal lpFileName As String) As Integer
+        Dim sBuffer As String = New String(Chr(0), 64)
+        Dim nLen As Integer = GPPS(sSection, sItem, Nothing, sBuffer, 64, lpFileName)
+        If nLen <= 0 Then Return nDefault
+        Return CInt(Val(sBuffer.Substring(0, nLen)))
+    End Function
 
     Public Function NSMsgBox(ByVal sMessage As String, ByVal nStyle As MsgBoxStyle, ByVal sTitle As String) As MsgBoxResult
         Dim sOtherStack As String = String.Empty

@@ -65,10 +65,13 @@ Partial Public Class CGlobals
     End Function
 
     ''' <summary>The program is closing (modOTError.gbExitingApplication).</summary>
-    Public ReadOnly Property gbExit() As Boolean
+    Public Property gbExit() As Boolean
         Get
             Return gbExitingApplication
         End Get
+        Set(ByVal bValue As Boolean)
+            gbExitingApplication = bValue
+        End Set
     End Property
 
     ''' <summary>The option chains' manager (modUtilityMain.goOptionsDataManager).</summary>

@@ -55,6 +55,10 @@ Public Class COptionFinderSettings
 
     Private msSaved As String = ""
 
+    Public Sub New()
+        msSaved = Image()
+    End Sub
+
     ''' <summary>Changed since it was last loaded, saved or read.</summary>
     Public ReadOnly Property Dirty As Boolean Implements IOptionFinderSettings.Dirty
         Get

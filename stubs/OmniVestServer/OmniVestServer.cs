@@ -97,8 +97,11 @@ namespace OmniVestServerStandIn
         public OmniVestServerHost(int nPort, string sRequiredVersion)
         {
             moHost = new ServiceHost(new OmniVestService(sRequiredVersion));
-            moHost.AddServiceEndpoint(typeof(IOmniVestService), new NetTcpBinding(SecurityMode.None), "net.tcp://127.0.0.1:" + nPort + "/OmniVest/tcp");
-            moHost.AddServiceEndpoint(typeof(IOmniVestPublisherService), new NetTcpBinding(SecurityMode.None), "net.tcp://127.0.0.1:" + nPort + "/OmniVestPublisher/tcp");
+            // One listener for both addresses (Mono opens one per listen address and binding).
+            var oListenUri = new Uri("net.tcp://127.0.0.1:" + nPort + "/");
+            var oBinding = new NetTcpBinding(SecurityMode.None);
+            moHost.AddServiceEndpoint(typeof(IOmniVestService), oBinding, "net.tcp://127.0.0.1:" + nPort + "/OmniVest/tcp", oListenUri);
+            moHost.AddServiceEndpoint(typeof(IOmniVestPublisherService), oBinding, "net.tcp://127.0.0.1:" + nPort + "/OmniVestPublisher/tcp", oListenUri);
             moHost.Open();
         }
 

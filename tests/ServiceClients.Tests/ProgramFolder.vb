@@ -3,11 +3,13 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports GatewayServer
 
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
-''' A program folder of its own for a test, with the error log and the progress object handed in
-''' as the program's launcher does through CBaseLib, and the gateway's stand-in on 127.0.0.1: the
-''' folder's Database\VTWeb.INI names the gateway; ServerRouting.ini and VTWeb.INI point the
-''' service clients at their servers' stand-ins.
+''' A program folder of its own for a test, with the globals, the error log and the progress object
+''' handed in as the program's launcher does (the last two through CBaseLib), and the gateway's
+''' stand-in on 127.0.0.1: the folder's Database\VTWeb.INI names the gateway; ServerRouting.ini
+''' and VTWeb.INI point the service clients at their servers' stand-ins.
 ''' </summary>
 Public NotInheritable Class ProgramFolder
     Implements IDisposable
@@ -30,6 +32,7 @@ Public NotInheritable Class ProgramFolder
         File.WriteAllText(Path.Combine(Dir, "Database", "VTWeb.INI"), "[OmniData]" & vbCrLf & "Gateway1=127.0.0.1:" & nGatewayPort & vbCrLf & sWeb)
         File.WriteAllText(Path.Combine(Dir, "ServerRouting.ini"), sRouting)
         VelnoMex.modAppUtils.AppPath = Dir
+        VelnoMex.modUtilityMain.goGlobals = New VelnoMex.CGlobals
         Dim oBusy As New VelnoMex.CBusy
         Call New ZenveLor.CBaseLib().InitError(Dir, "ServiceClients.log", oBusy, oBusy)
         moGateway.Start(nGatewayPort, Array.ConvertAll(CGatewayServer.PortKeys, Function(sKey) FreePort()))
@@ -64,8 +67,8 @@ End Class
 
 ''' <summary>
 ''' A server's stand-in, run as its own program for a test class (Mono's WCF listener can fail on a
-''' thread of its own after it is closed, which would end the process that hosts it), with its
-''' port, its upload port and its upload folder on the command line.
+''' thread of its own after it is closed, which would end the process that hosts it): Arguments
+''' gives its command line from Port, DataPort (its upload page) and Folder (where it stores).
 ''' </summary>
 Public MustInherit Class StandInServer
     Implements IDisposable

@@ -1,0 +1,39 @@
+Imports QuariVex
+Imports VelnoMex
+Imports ZenveLor
+
+''' <summary>
+''' The end-of-day download: a symbol's history from the distribution stand-in into the local
+''' store, and read back through the OmniData history provider as the program loads a chart.
+''' </summary>
+<Collection(COmniDataFolder.COLLECTION)>
+Public Class DownloadTests
+
+    Private ReadOnly moFolder As COmniDataFolder
+
+    Public Sub New(ByVal oFolder As COmniDataFolder)
+        moFolder = oFolder
+    End Sub
+
+    <Fact>
+    Public Sub DownloadedHistoryIsReadBackFromTheLocalStore()
+        Dim adDate() As Date = Nothing, afOpen() As Single = Nothing, afHigh() As Single = Nothing, afLow() As Single = Nothing
+        Dim afClose() As Single = Nothing, afVolume() As Single = Nothing, afOpenInt() As Single = Nothing
+        Dim dLastUpdated As Date, dStartRequested As Date
+
+        ' Only the symbols asked for are downloaded (no OmniData install on this machine).
+        goGlobals.DownloadFLSymbolsOnly = True
+        Assert.True(moFolder.BatchDownload.DownloadSymbol("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+
+        Dim oHistory As INSLoadSave = New CLSNSData
+        Dim nNumRec As Integer = oHistory.LoadData("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 10000, Date.MaxValue, _
+                                                   enuPeriodicity.enuPeriodDaily, 1, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated, dStartRequested)
+
+        ' The made history: the weekdays of 2023, the first close 20 + 5 sin 0 = 20.
+        Assert.Equal(260, nNumRec)
+        Assert.Equal(New Date(2023, 1, 2), adDate(0))
+        Assert.Equal(New Date(2023, 12, 29), adDate(nNumRec - 1))
+        Assert.Equal(20.0F, afClose(0))
+    End Sub
+
+End Class

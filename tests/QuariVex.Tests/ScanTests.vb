@@ -1,0 +1,56 @@
+Imports OmniDataServer
+Imports QuariVex
+Imports VelnoMex
+Imports VTVBA110
+Imports ZenveLor
+
+''' <summary>
+''' A technical scan rule as a scan list runs it: the rule's formula written in the list's script
+''' folder, compiled by the script IDE, and evaluated by the technical scans on each symbol's
+''' history in the scans' cache (built from the history downloaded from the stand-in).
+''' </summary>
+<Collection(COmniDataFolder.COLLECTION)>
+Public Class ScanTests
+
+    Private ReadOnly moFolder As COmniDataFolder
+
+    Public Sub New(ByVal oFolder As COmniDataFolder)
+        moFolder = oFolder
+    End Sub
+
+    ''' <summary>Whether the made history's last close is above the average of its last 10.</summary>
+    Private Shared Function CloseAboveAverage(ByVal sSymbol As String) As Boolean
+        Dim adDate() As Date = Nothing, afOpen() As Single = Nothing, afHigh() As Single = Nothing, afLow() As Single = Nothing
+        Dim afClose() As Single = Nothing, afVolume() As Single = Nothing
+        Assert.True(COmniDataServer.MadeHistory(sSymbol, Date.MinValue, Date.MaxValue, adDate, afOpen, afHigh, afLow, afClose, afVolume))
+        Return afClose.Last() > afClose.Skip(afClose.Length - 10).Average()
+    End Function
+
+    <Fact>
+    Public Sub TechnicalRuleIsEvaluatedOnTheDownloadedHistory()
+        goGlobals.DownloadFLSymbolsOnly = True
+        For Each sSymbol As String In {"ACME", "BOLT", "CRUX"}
+            Assert.True(moFolder.BatchDownload.DownloadSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Next
+        moFolder.InitializeOmniScans()
+
+        Dim oScans As New CTechnicalScans(enuSymbolType.enuSymbolTypeStock)
+        Assert.True(oScans.SaveFormulaToVBAPath("MadeScan", CTechnicalScans.enuScanFormulaType.enuTechnicalFormula, "MadeScan_1", "Close > Average(Close, 10)"))
+        Dim sErrors As String = ""
+        oScans.Compile("MadeScan", sErrors)
+        Assert.Equal("", sErrors)
+
+        Dim oFormula As New CVBATechnicalFormula("MadeScan_1")
+        Try
+            ' On the made history: ACME's and CRUX's last closes are above their 10-bar average,
+            ' BOLT's below.
+            Dim abExpected() As Boolean = {CloseAboveAverage("ACME"), CloseAboveAverage("BOLT"), CloseAboveAverage("CRUX")}
+            Assert.Equal({True, False, True}, abExpected)
+            Dim abEvaluated() As Boolean = New String() {"ACME", "BOLT", "CRUX"}.Select(Function(s) oScans.Evaluate(New TypeSymbol(s, "US", "NYSE", enuSymbolType.enuSymbolTypeStock), oFormula)).ToArray()
+            Assert.Equal(abExpected, abEvaluated)
+        Finally
+            oFormula.Dispose()
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,52 @@
+Imports System.IO
+Imports System.Threading
+Imports VTProcess110
+
+''' <summary>
+''' The data server on the real-time feed: it loads the OmniData feed (091) through the RT manager
+''' (003), logs in (the feed's servers are the NeXX API stand-in's on 127.0.0.1, named by the web
+''' service's stand-in), opens a handle for each data object, and the quotes the feed sends go into
+''' the object's fields and its last bar.
+''' </summary>
+Public Class FeedTests
+
+    Private Shared Sub WaitFor(ByVal oCondition As Func(Of Boolean))
+        Dim dUntil As Date = Now.AddSeconds(30)
+        Do Until oCondition()
+            Assert.True(Now < dUntil, "Timed out; the log: " & ErrorLog())
+            System.Windows.Forms.Application.DoEvents()
+            Thread.Sleep(20)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub QuotesUpdateTheLastBar()
+        NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+        File.WriteAllText(Path.Combine(msDir, "OTWebService.xml"),
+            "<OTWebService><Setting Name=""SS1"" Value=""127.0.0.1"" /><Setting Name=""BD1"" Value=""127.0.0.1"" /></OTWebService>")
+        Using oService As New OTWebServiceStandIn.OTWebServiceHost(0, Path.Combine(msDir, "OTWebService.xml"))
+            File.WriteAllText(Path.Combine(msDir, "Database", "VTWeb.INI"), "[URLs]" & vbCrLf & "OTWebService=" & oService.Url & vbCrLf)
+            ' The strategies (none) and the brokers (none), as the start makes them.
+            moGlobals.goVote = New VTVotingEngine110.CStrategyManager
+            goBrokerManager = New VTBrokerageEngine110.CBrokerManager
+
+            Dim oServer As CDataServer = modMain.goDataServer
+            Dim sFeed As String = GetType(RTNanexx).Assembly.Location
+            oServer.CreateObject(New Uri(msDir & "/").MakeRelativeUri(New Uri(sFeed)).ToString().Replace("/", "\"), "RTNanexx")
+            oServer.InitializeRealtimeDirect("", "user", "password", 30)
+            WaitFor(Function() oServer.RTConnected())
+
+            Dim oData As CRTData = oServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+            Assert.NotEqual(0, oData.Handle)
+            Dim oDP As IOTDP = oData.DPObject(enuPeriodicity.enuPeriodDaily, 1)
+            WaitFor(Function() oData.GetRTFieldDouble(enuField.enuFieldLast) > 0 AndAlso oDP.NumRec > 0 AndAlso oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
+
+            ' Today's bar closes at the last trade and spans every trade of the day so far.
+            Dim fLast As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast))
+            Assert.Equal(oDP.TradePeriodPC.MakeTradeDate(oData.GetRTFieldDate(enuField.enuFieldTradeTime)), oDP.Date(oDP.NumRec - 1))
+            Assert.InRange(fLast, oDP.Low(oDP.NumRec - 1), oDP.High(oDP.NumRec - 1))
+            oServer.Terminate()
+        End Using
+    End Sub
+
+End Class

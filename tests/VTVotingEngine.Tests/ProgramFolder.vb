@@ -1,0 +1,58 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+
+' The voting engine keeps its lists, the licence and the error log in module globals, as the
+' program has one of each: tests run one at a time.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' A program folder of the test's own, laid out as the build lays the program out: Dlls\ (this
+''' test folder's built-ins, the same builds as out\Dlls), Plugins\ with the made plug-in, the
+''' program icon, the exchange database, and the error log.
+''' </summary>
+Friend Module ProgramFolder
+    Friend msDir As String
+    Friend ReadOnly msBin As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
+
+    Friend Function Shipped(ByVal ParamArray asPath() As String) As String
+        Return Path.GetFullPath(Path.Combine({msBin, "..", "..", "..", ".."}.Concat(asPath).ToArray()))
+    End Function
+
+    ''' <summary>The made plug-in as its project builds it.</summary>
+    Friend Function MadePlugin() As String
+        Return Shipped("tests", "VTVotingEngine.MadePlugin", "bin", "Debug", "MadePlugin.dll")
+    End Function
+
+    Friend Sub NewFolder()
+        msDir = Path.Combine(Path.GetTempPath(), "votingengine-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Plugins"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Bitmaps"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Database"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        ' Dlls\ is this folder: the built-ins the test itself runs on.
+        Using oLink As Process = Process.Start(New ProcessStartInfo("ln", "-s """ & msBin & """ """ & Path.Combine(msDir, "Dlls") & """") With {.UseShellExecute = False})
+            oLink.WaitForExit()
+        End Using
+        File.Copy(Shipped("009_ZenveLor", "src", "Bitmaps", "VelmeVik.ico"), Path.Combine(msDir, "Bitmaps", "VelmeVik.ico"))
+        File.Copy(Shipped("out", "Database", "ExchangeInfo.otd"), Path.Combine(msDir, "Database", "ExchangeInfo.otd"))
+        modAppUtils.AppPath = msDir
+        Dim oBusy As New CBusy
+        Call New CBaseLib().InitError(msDir, "VotingEngine.log", oBusy, oBusy)
+        modUtilityMain.goGlobals = New CGlobals
+        modUtilityMain.goGlobals.Utility = New CUtility
+        If modUtilityMain.goTradePeriodMgr Is Nothing Then
+            Dim oTradePeriods As New VTExchangeMgr110.CTradePeriodMgr
+            oTradePeriods.DefaultCountry = "US"
+            oTradePeriods.DefaultExchange = "NASDAQ"
+            oTradePeriods.InitializeADO(msDir & "\Database\ExchangeInfo.otd")
+            modUtilityMain.goTradePeriodMgr = oTradePeriods
+        End If
+    End Sub
+
+    Friend Function ErrorLog() As String
+        Dim sLog As String = Path.Combine(msDir, "VotingEngine.log")
+        Return If(File.Exists(sLog), File.ReadAllText(sLog), "")
+    End Function
+End Module
