@@ -5,4 +5,4 @@ cd "$(dirname "$0")"
 dotnet build VelmeVik.sln -nologo -v q
 RUNNER="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 TESTS=$(grep -oE 'tests\\[A-Za-z.]+\\[A-Za-z.]+\.Tests\.vbproj' VelmeVik.sln | sed -E 's#tests\\([^\\]+)\\(.+)\.vbproj#tests/\1/bin/Debug/\2.dll#')
-MONO_IOMAP=all MONO_ENV_OPTIONS=--debug xvfb-run -a mono "$RUNNER" $TESTS -noshadow -parallel none
+MONO_IOMAP=all MONO_ENV_OPTIONS=--debug xvfb-run -a -n $((100 + RANDOM % 800)) mono "$RUNNER" $TESTS -noshadow -parallel none

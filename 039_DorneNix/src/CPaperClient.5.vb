@@ -386,7 +386,8 @@ Partial Public Class CPaperClient
         Else
             Select Case True
                 Case oOrder.OrderType = IOrder.enuOrderType.enuMarket, oOrder.OrderType = IOrder.enuOrderType.enuThru, _
-                        oOrder.OrderType = IOrder.enuOrderType.enuLimitClose, oOrder.OrderType = IOrder.enuOrderType.enuBarOpen
+                        oOrder.OrderType = IOrder.enuOrderType.enuLimitClose, oOrder.OrderType = IOrder.enuOrderType.enuBarOpen, _
+                        oOrder.OrderType = IOrder.enuOrderType.enuMarketOpen
                     bReady = True
                 Case oOrder.OrderType = IOrder.enuOrderType.enuLimit
                     'can not be filled until next price comes out

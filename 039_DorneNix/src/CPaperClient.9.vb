@@ -159,7 +159,7 @@ Partial Public Class CPaperClient
             nOrderType = ScreenForNull(oRS.Fields("Position Type").Value, 0)
 
             eEntryOrderType = IIf(nOrderType = 1, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell)
-            ' A BUY entry is paired with a SHORT exit and a SELL entry with a BUY_TO_COVER exit.
+            ' A buy entry is paired with a sell exit and a sell (short) entry with a cover exit.
             eExitOrderType = IIf(eEntryOrderType = IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover)
 
             oNewPos.AccountName = sAccountName
