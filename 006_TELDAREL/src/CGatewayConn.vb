@@ -100,6 +100,31 @@ Public Class CGatewayConn
         Public Function IsEntitledForOmniScans(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
             Return False
         End Function
+
+        Public Function IsEntitledForTradeView(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
+            Return IsEntitledForSubscription(asEntitlements, "TradeView", Nothing, sCountry, nSymbolType, False)
+        End Function
+
+        Public Function IsEntitledForStrategyUpload(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
+            Return IsEntitledForSubscription(asEntitlements, "StrategyUpload", Nothing, sCountry, nSymbolType, False)
+        End Function
+
+        ''' <summary>
+        ''' Real-time options (either flag) or end-of-day options.
+        ''' </summary>
+        Public Function IsEntitledForOptions(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
+            Return IsEntitledForSubscription(asEntitlements, "OptionsRT", Nothing, sCountry, nSymbolType, False) OrElse _
+                   IsEntitledForSubscription(asEntitlements, "OptionsRT", Nothing, sCountry, nSymbolType, True) OrElse _
+                   IsEntitledForSubscription(asEntitlements, "OptionsEOD", Nothing, sCountry, nSymbolType, False)
+        End Function
+
+        ''' <summary>
+        ''' The delayed OmniData feed, unless real-time US stocks are granted.
+        ''' </summary>
+        Public Function IsEntitledForOmniDataDelayed(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Boolean
+            If IsEntitledForSubscription(asEntitlements, "US_Stocks", Nothing, sCountry, nSymbolType, True) Then Return False
+            Return IsEntitledForSubscription(asEntitlements, "OmniData", Nothing, sCountry, nSymbolType, False)
+        End Function
         
         Public Function IsEntitledForSymbolType(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, _
                                                 ByVal bRealTime As Boolean) As Boolean
@@ -152,6 +177,9 @@ Public Class CGatewayConn
 
     Private moFileThread As CThread
     Private mdLastUpdate As Date
+    Private moLastLogin As CLoginResult
+    ' Whether a failed server's error is reported to the user as well as logged.
+    Private mbReportErrors As Boolean = True
 #End Region
 
 #Region " IDisposable Members "
@@ -180,6 +208,36 @@ Public Class CGatewayConn
         oResult = New CLoginResult(Nothing, Nothing)
         ConnectInternal(nEODMode, sUser, sPassword, nTimeout, oResult)
     End Sub
+
+    Public Sub Connect(ByVal nEODMode As modCommDataFeed.enuDataMode, ByVal sUser As String, _
+                        ByVal sPassword As String, ByVal nTimeout As TimeSpan, ByVal bReportErrors As Boolean, ByRef oResult As CLoginResult)
+        mbReportErrors = bReportErrors
+        Connect(nEODMode, sUser, sPassword, nTimeout, oResult)
+    End Sub
+
+    ''' <summary>
+    ''' The distribution servers, their ports and cookies that the last login named (empty before).
+    ''' </summary>
+    Public ReadOnly Property DistributionServers() As String()
+        Get
+            If moLastLogin Is Nothing OrElse moLastLogin.asDistrServers Is Nothing Then Return New String() {}
+            Return moLastLogin.asDistrServers
+        End Get
+    End Property
+
+    Public ReadOnly Property DistributionServersPorts() As Integer()
+        Get
+            If moLastLogin Is Nothing OrElse moLastLogin.anDistrPorts Is Nothing Then Return New Integer() {}
+            Return moLastLogin.anDistrPorts
+        End Get
+    End Property
+
+    Public ReadOnly Property DistributionServersCookies() As Integer()
+        Get
+            If moLastLogin Is Nothing OrElse moLastLogin.anDistrCookies Is Nothing Then Return New Integer() {}
+            Return moLastLogin.anDistrCookies
+        End Get
+    End Property
 
     Public Function BeginConnect(ByVal nEODMode As modCommDataFeed.enuDataMode, ByVal sUser As String, ByVal sPassword As String, ByVal oCallback As AsyncCallback, _
                                  ByVal oState As Object) As IAsyncResult
@@ -356,10 +414,10 @@ Public Class CGatewayConn
                     Return
 
                 Catch oEx As TimeoutException
-                    LogException(oEx, True)
+                    LogException(oEx, mbReportErrors)
 
                 Catch oEx As CNSException
-                    LogException(oEx, True)
+                    LogException(oEx, mbReportErrors)
                     If (oEx.ErrorCode = enuNSError.enuConfigError) Then
                         Throw
                     Else
@@ -368,7 +426,7 @@ Public Class CGatewayConn
                     End If
 
                 Catch oEx As Exception
-                    LogException(oEx, True)
+                    LogException(oEx, mbReportErrors)
                     oException = oEx ' try next server
                 End Try
 
@@ -500,7 +558,13 @@ Public Class CGatewayConn
                         .nCustomerNumber = 0
                     End If
 
+                    ' The features the login grants, for the program as a whole (always for the US).
+                    goGlobals.EntitledForOptions = .IsEntitledForOptions("US", enuSymbolType.enuSymbolTypeOption)
+                    goGlobals.EntitledForOmniDataDelayed = .IsEntitledForOmniDataDelayed("US", enuSymbolType.enuSymbolTypeStock)
+                    goGlobals.TradeViewFeature = .IsEntitledForTradeView("US", enuSymbolType.enuSymbolTypeStock)
+                    goGlobals.EntitledForStrategyUpload = .IsEntitledForStrategyUpload("US", enuSymbolType.enuSymbolTypeStock)
                 End With
+                moLastLogin = oResult
 
                 Log("{0}: Successfully connected to the Gateway server ({1}).", nEODMode, moConnection.RemoteHost)
                 mdLastUpdate = Now

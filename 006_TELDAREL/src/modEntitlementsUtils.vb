@@ -46,6 +46,27 @@ Public Module modEntitlementsUtils
         Next
     End Sub
 
+    ''' <summary>
+    ''' True when an entitlement of that subscription (and code name, unless Nothing) grants the
+    ''' country's symbols of that type, real-time or not as bRealTime asks.
+    ''' </summary>
+    Public Function IsEntitledForSubscription(ByVal asEntitlements() As String, ByVal sSubscription As String, ByVal sCodeName As String, _
+                                              ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bRealTime As Boolean) As Boolean
+        Dim sName As String = Nothing, sCode As String = Nothing, bMonthly As Boolean, bRTServer As Boolean, sOptionHier As String = Nothing
+        Dim aoItems() As TypeEntitlementItem = Nothing, nNumItems As Integer
+
+        If asEntitlements Is Nothing Then Return False
+        For Each sEntitlement As String In asEntitlements
+            ParseEntitlements(sEntitlement, sName, sCode, bMonthly, bRTServer, sOptionHier, aoItems, nNumItems)
+            If String.Equals(sName, sSubscription, StringComparison.OrdinalIgnoreCase) AndAlso _
+               (sCodeName Is Nothing OrElse String.Equals(sCode, sCodeName, StringComparison.OrdinalIgnoreCase)) AndAlso _
+               EntitlementExists(aoItems, nNumItems, New TypeEntitlementItem(sCountry, nSymbolType, bRealTime)) Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
     Public Function EntitlementExists(ByVal aoItems() As TypeEntitlementItem, ByVal nNumItems As Integer, ByVal oItem As TypeEntitlementItem) As Boolean
         For nIndex As Integer = 0 To nNumItems - 1
             If String.Equals(aoItems(nIndex).sCountry, oItem.sCountry, StringComparison.OrdinalIgnoreCase) AndAlso _

@@ -36,7 +36,7 @@ Imports System.Security.Permissions
     ''' Every TabStop control, and every RadioButton, found under this control at any depth. It is
     ''' filled and sorted by TabIndex in Initialize.
     ''' </summary>
-    Private maoControls() As Control
+    Private maoControls() As Control = New Control() {}
 
     Public Property Visible() As Boolean
         Get

@@ -332,7 +332,7 @@ Imports System.Collections.Generic
 
         Try
             InitLogWriter()
-            moLogFile.WriteLine(sInfo)
+            moLogFile?.WriteLine(sInfo)
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
         Finally
@@ -623,7 +623,9 @@ HandleGenericSystemError:
             moLogFile.AutoFlush = True
 
         Catch ex As Exception
-            ' On failure the lock is released here and moLogFile keeps its previous value.
+            ' On failure the lock is released here and no log file is open (a line logged before
+            ' InitError names none): WLog then writes nothing.
+            moLogFile = Nothing
             moLogLock.ReleaseWriterLock()
             TraceError("InitLogWriter - Failed to create the log file: {0}\{1} - {2}", msLogPath, msLogFileName, ex.ToString)
         End Try

@@ -6,6 +6,7 @@ Public Class CNSTreeNodeSymbolList
     Private moSymbolList As CSymbolList
 
     Public Sub New(ByVal oSymbolList As CSymbolList)
+        Text = oSymbolList.ListName
         moSymbolList = oSymbolList
     End Sub
 

@@ -2613,7 +2613,8 @@ AddSymbol:
 
             moStatusForm = New frmBatchDownload
 
-            If IsWindowVisible(gnAppWindow) Then
+            ' Without the program's window (none given) the form is centred on the screen.
+            If gnAppWindow <> IntPtr.Zero AndAlso IsWindowVisible(gnAppWindow) Then
                 moStatusForm.StartPosition = FormStartPosition.Manual
                 CenterWindow(moStatusForm.Handle, gnAppWindow, False)
             Else

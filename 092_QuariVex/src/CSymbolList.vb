@@ -1749,9 +1749,11 @@ Imports VTVBA110
                         ' as technical formulas built from their bounds.
                         strTechnicalFormula = BuildQuoteRuleFormula(oRule)
                     End If
-                    ' Dynamic scan lists save rule formulas as enuScan, other lists as
-                    ' enuFloatArray. The rule index in the name is 1-based.
-                    goTechnicalScans.SaveFormulaToVBAPath(ListFileName, If(mbDynamicScanList, CTechnicalScans.enuScanFormulaType.enuBoolArray, CTechnicalScans.enuScanFormulaType.enuFloatArray), ListFileName & "_" & (i + 1).ToString, strTechnicalFormula)
+                    ' Dynamic scan lists save rule formulas as scan formulas (enuScan in the first
+                    ' commit, which the enum lacks: the technical formula that Evaluate binds as a
+                    ' CVBATechnicalFormula), other lists as enuFloatArray. The rule index in the name
+                    ' is 1-based.
+                    goTechnicalScans.SaveFormulaToVBAPath(ListFileName, If(mbDynamicScanList, CTechnicalScans.enuScanFormulaType.enuTechnicalFormula, CTechnicalScans.enuScanFormulaType.enuFloatArray), ListFileName & "_" & (i + 1).ToString, strTechnicalFormula)
                 Else
                     ' Parse errors from fundamental rules land in the same sErrors string as the
                     ' technical compile errors.
@@ -1868,9 +1870,9 @@ Imports VTVBA110
 
         If nCurrentRuleIndex >= 0 Then
             For n = 0 To CriteriaRules.Count - 1
-                ' The ".TXT" suffix keeps rule 1's prefix from matching rule 11: "FileName:
-                ' L_1.TXT" does not match lines starting "FileName: L_11.TXT".
-                sLine = "FileName: " & ListFileName & "_" & (n + 1) & ".TXT"
+                ' The ".txt" suffix keeps rule 1's prefix from matching rule 11: "FileName:
+                ' L_1.txt" does not match lines starting "FileName: L_11.txt".
+                sLine = "FileName: " & ListFileName & "_" & (n + 1) & CTechnicalScans.FORMULA_EXTENSION
                 bFirst = True
                 For i = 0 To asErrors.Length - 1
                     If asErrors(i).StartsWith(sLine) Then
@@ -1882,7 +1884,7 @@ Imports VTVBA110
                                 sCurrentErrors &= "The current Criteria Rule:" & vbCrLf
                                 bFirst = False
                             End If
-                            ' "FileName: L_2.TXT; msg" becomes a tab followed by "msg".
+                            ' "FileName: L_2.txt; msg" becomes a tab followed by "msg".
                             sCurrentErrors &= asErrors(i).Replace(sLine & "; ", vbTab) & vbCrLf
                         Else
                             If bFirst Then
@@ -1902,7 +1904,7 @@ Imports VTVBA110
         Else
             ' With index -1 only the sort formula's lines are kept; criteria rule lines are
             ' dropped.
-            sLine = "FileName: " & ListFileName & "_Sort_1.TXT"
+            sLine = "FileName: " & ListFileName & "_Sort_1" & CTechnicalScans.FORMULA_EXTENSION
             bFirst = True
             For i = 0 To asErrors.Length - 1
                 If asErrors(i).StartsWith(sLine) Then

@@ -29,6 +29,12 @@ Public Class CTechnicalScans
     End Enum
 #End Region
 
+    ''' <summary>
+    ''' The formula files' extension, the script IDE's own (it compiles a list's folder's "*.txt"
+    ''' files, and names them so in its error lines).
+    ''' </summary>
+    Friend Const FORMULA_EXTENSION As String = VTVBA110.CIDE.VBA_EXTENSION
+
 #Region "Private Variables"
     Private mbInitialized As Boolean
     Private mbCacheFileInitialized As Boolean
@@ -228,7 +234,7 @@ Public Class CTechnicalScans
     End Sub
 
     ''' <summary>
-    ''' Writes the formula to msVBAPath\sListName\sFormulaName.TXT and overwrites any existing
+    ''' Writes the formula to msVBAPath\sListName\sFormulaName.txt and overwrites any existing
     ''' file. Returns True only when the write completes.
     ''' </summary>
     Public Function SaveFormulaToVBAPath(ByVal sListName As String, ByVal nFormulaType As enuScanFormulaType, ByVal sFormulaName As String, ByVal sFormulaText As String) As Boolean
@@ -246,7 +252,7 @@ Public Class CTechnicalScans
             If Not Directory.Exists(sPath) Then Directory.CreateDirectory(sPath)
 
             'Write the formula file
-            oWriter = New StreamWriter(sPath & "\" & sFormulaName & ".TXT", False)
+            oWriter = New StreamWriter(sPath & "\" & sFormulaName & FORMULA_EXTENSION, False)
             If nFormulaType = enuScanFormulaType.enuTechnicalFormula Then
                 ' CrLf pairs become spaces so the whole formula is one Return expression on
                 ' the line after the type header. For example, enuFloatArray with "Close > 10"
@@ -284,9 +290,9 @@ Public Class CTechnicalScans
 
             If Not oDir.Exists Then Exit Sub
 
-            ' Only files named ListFileName_*.TXT are removed. The directory itself and any
+            ' Only files named ListFileName_*.txt are removed. The directory itself and any
             ' other files are kept.
-            aoFiles = oDir.GetFiles(oList.ListFileName & "_*.TXT")
+            aoFiles = oDir.GetFiles(oList.ListFileName & "_*" & FORMULA_EXTENSION)
             For nFile = 0 To aoFiles.Length - 1
                 File.Delete(aoFiles(nFile).FullName)
             Next
@@ -309,9 +315,9 @@ Public Class CTechnicalScans
 
             If Not oDir.Exists Then Exit Sub
 
-            ' Only *.TXT files directly in msVBAPath are removed. Subdirectories are left
+            ' Only *.txt files directly in msVBAPath are removed. Subdirectories are left
             ' alone.
-            aoFiles = oDir.GetFiles("*.TXT")
+            aoFiles = oDir.GetFiles("*" & FORMULA_EXTENSION)
             For nFile = 0 To aoFiles.Length - 1
                 Try
                     ' A file that cannot be deleted because access is denied is skipped so the

@@ -42,6 +42,7 @@ Public Class CNSTreeNodeFolder
 	Private moFolder As CSymbolListFolder
 	
 	Public Sub New(ByVal oFolder As CSymbolListFolder)
+		Text = oFolder.FolderName
 		moFolder = oFolder
 	End Sub
 

@@ -1,4 +1,4 @@
-Imports System.ComponentModel
+﻿Imports System.ComponentModel
 Imports ZenveLor
 
 ''' <summary>
@@ -19,19 +19,9 @@ Public Class ctlNSTreeview
     Private moNewSelectedNode As TreeNode
     Private mnFormHeight As Integer
 
-    'win32 api
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, _
-                                                                            ByVal wMsg As Integer, _
-                                                                            ByVal wParam As Integer, _
-                                                                            ByVal lParam As IntPtr) As Integer
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, _
-                                                                            ByVal wMsg As Integer, _
-                                                                            ByVal wParam As Integer, _
-                                                                            ByRef lParam As TVITEM) As Integer
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, _
-                                                                            ByVal wMsg As Integer, _
-                                                                            ByVal wParam As Integer, _
-                                                                            ByRef lParam As TVHITTESTINFO) As Integer
+    ' The tree's state images and hit tests go through the WinForms tree (StateImageList,
+    ' StateImageIndex, HitTest), which sends the tree-view messages (TVM_SETIMAGELIST, TVM_SETITEM,
+    ' TVM_HITTEST) on Windows and draws and tests the same itself elsewhere.
 
     '* Win32 constants for treeview checkbox states.
     Private Const TV_FIRST As Integer = &H1100
@@ -68,41 +58,8 @@ Public Class ctlNSTreeview
     ''' This holds the count labels in row order, starting at index 1. It must hold a Collection
     ''' before the first refresh.
     ''' </summary>
-    Private mcolSymbolCountLabels As Collection
+    Private mcolSymbolCountLabels As New Collection
 
-#Region " Win32 Types "
-    ''' <summary>
-    ''' The field order mirrors the native TVITEM layout so SendMessage can pass the structure by
-    ''' reference.
-    ''' </summary>
-    Private Structure TVITEM
-        Dim mask As Integer
-        Dim hItem As IntPtr
-        Dim state As Integer
-        Dim stateMask As Integer
-        Dim pszText As Integer
-        Dim cchTextMax As Integer
-        Dim iImage As Integer
-        Dim iSelectedImage As Integer
-        Dim cChildren As Integer
-        Dim lParam As Integer
-    End Structure
-
-    Private Structure POINTAPI
-        Dim x As Integer
-        Dim y As Integer
-    End Structure
-
-    ''' <summary>
-    ''' pt is the input in client coordinates; flags and hItem are filled in by TVM_HITTEST.
-    ''' </summary>
-    Private Structure TVHITTESTINFO
-        Dim pt As POINTAPI
-        Dim flags As Integer
-        Dim hItem As IntPtr
-    End Structure
-
-#End Region
 
 #End Region
 #Region " Events "
@@ -313,12 +270,9 @@ Public Class ctlNSTreeview
     '       Initializes treeview state checkbox states
     ' =================================================================================================
     Private Sub InitializeTreeview(ByVal imlStateImageList As ImageList)
-        Dim nResult As Integer
-
-        ' This replaces the tree's state image list with imlStateImageList, so state indices 0 to
-        ' 5 draw this control's own images instead of the two built-in checkbox images. Reading
-        ' tvTreeView.Handle creates the native window if it does not exist yet.
-        nResult = SendMessage(tvTreeView.Handle, TVM_SETIMAGELIST, TVSIL_STATE, imlStateImageList.Handle)
+        ' This replaces the tree's state images with imlStateImageList, so state indices 1 to 5
+        ' draw this control's own images instead of the two built-in checkbox images.
+        tvTreeView.StateImageList = imlStateImageList
     End Sub
 
     ' =================================================================================================
@@ -388,22 +342,10 @@ Public Class ctlNSTreeview
     '           5   locked
     ' =================================================================================================
     Friend Sub SetTreeNodeState(ByVal oTreeNode As TreeNode, ByVal nImageIndex As Integer)
-        Dim nResult As Integer
-        Dim tvThisItem As New TVITEM
-
         If Not (oTreeNode Is Nothing) Then
-            ' set properties we wish to change
-            tvThisItem.mask = TVIF_HANDLE Or TVIF_STATE
-            tvThisItem.hItem = oTreeNode.Handle
-            tvThisItem.stateMask = TVIS_STATEIMAGEMASK
-            ' The state image index lives in bits 12 to 15 of the item state, so multiplying by
-            ' &H1000 shifts it there. For example, index 2 (checked) becomes &H2000. The stateMask
-            ' limits the change to those four bits, so only indices 0 to 15 can be shown, and the
-            ' selection and expansion bits stay as they are.
-            tvThisItem.state = nImageIndex * &H1000
-
-            ' Send the message to the control
-            nResult = SendMessage(tvTreeView.Handle, TVM_SETITEM, 0, tvThisItem)
+            ' Index 0 shows no state image; the others show that image of imlStateImageList. Only
+            ' the state image changes, the selection and expansion stay as they are.
+            oTreeNode.StateImageIndex = If(nImageIndex = mnCHECKBOX_NONE, -1, nImageIndex)
         End If
     End Sub
 
@@ -433,21 +375,14 @@ Public Class ctlNSTreeview
     Public Function GetTreeNodeHitAtCheckBoxByClientPosition(ByVal nXClientPos As Integer, _
                                                              ByVal nYClientPos As Integer) As TreeNode
         Dim sStack As String = String.Empty
-        Dim vResult As Integer
         Dim oCurrentNode As TreeNode
-
-        Dim hti As TVHITTESTINFO
 
         Try
             oCurrentNode = Nothing
-            hti.pt.x = nXClientPos
-            hti.pt.y = nYClientPos
-            vResult = SendMessage(tvTreeView.Handle, TVM_HITTEST, 0, hti)
-            ' TVM_HITTEST returns the item handle, or 0 when the point is not over an item.
-            ' TVHT_ONITEMSTATEICON narrows the hit to the checkbox image, and FromHandle maps the
-            ' handle back to the managed node.
-            If vResult <> 0 AndAlso (hti.flags And TVHT_ONITEMSTATEICON) <> 0 Then
-                oCurrentNode = TreeNode.FromHandle(tvTreeView, New IntPtr(vResult))
+            ' Only a hit on the node's checkbox (its state image) counts.
+            Dim oHit As TreeViewHitTestInfo = tvTreeView.HitTest(nXClientPos, nYClientPos)
+            If oHit.Node IsNot Nothing AndAlso oHit.Location = TreeViewHitTestLocations.StateImage Then
+                oCurrentNode = oHit.Node
             End If
 
             Return oCurrentNode
@@ -463,20 +398,15 @@ Public Class ctlNSTreeview
     Public Function GetTreeNodeHitAtItemTextByClientPosition(ByVal nXClientPos As Integer, _
                                                              ByVal nYClientPos As Integer) As TreeNode
         Dim sStack As String = String.Empty
-        Dim vResult As Integer
         Dim oCurrentNode As TreeNode
-
-        Dim hti As TVHITTESTINFO
 
         Try
             oCurrentNode = Nothing
-            hti.pt.x = nXClientPos
-            hti.pt.y = nYClientPos
-            vResult = SendMessage(tvTreeView.Handle, TVM_HITTEST, 0, hti)
             ' Only a hit on the item icon or the item label counts. The checkbox, the indent, the
             ' expand button and the space to the right of the label all return Nothing.
-            If vResult <> 0 AndAlso (hti.flags And TVHT_ONITEM) <> 0 Then
-                oCurrentNode = TreeNode.FromHandle(tvTreeView, New IntPtr(vResult))
+            Dim oHit As TreeViewHitTestInfo = tvTreeView.HitTest(nXClientPos, nYClientPos)
+            If oHit.Node IsNot Nothing AndAlso (oHit.Location = TreeViewHitTestLocations.Image OrElse oHit.Location = TreeViewHitTestLocations.Label) Then
+                oCurrentNode = oHit.Node
             End If
 
             Return oCurrentNode

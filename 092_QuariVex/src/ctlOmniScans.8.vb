@@ -14,7 +14,8 @@ Partial Public Class ctlOmniScans
 #End Region
 
 #Region "Private Variables"
-    Private mcolIgnoreFundFields As System.Collections.Specialized.StringCollection
+    ' The fundamental fields the sort menus leave out (none are known: the list that filled it is lost).
+    Private mcolIgnoreFundFields As New System.Collections.Specialized.StringCollection
 
 #Region "Criteria Rules"
 #Region "Management Routines"

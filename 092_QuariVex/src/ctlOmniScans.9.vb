@@ -10,7 +10,8 @@ Imports VTOmniVestAPI110
 Partial Public Class ctlOmniScans
     Inherits ZenveLor.ctlVB6UserControlBase
 
-    Friend msLanguageDll() As String
+    ' The language library the sort formula editor reads its words from, as 048 and 089 name it.
+    Friend msLanguageDll() As String = {"\Dlls\VTLanguage110.dll"}
     ''' <summary>
     ''' Editor text captured when the builder opens. Cancel restores it.
     ''' </summary>

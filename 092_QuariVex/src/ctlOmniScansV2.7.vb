@@ -41,7 +41,8 @@ Partial Public Class ctlOmniScansV2
     ''' Holds the sort text that Cancel in the formula builder restores.
     ''' </summary>
     Private msSortCriteriaBeforeEdit As String
-    Friend msLanguageDll() As String
+    ' The language library the sort formula editor reads its words from, as 048 and 089 name it.
+    Friend msLanguageDll() As String = {"\Dlls\VTLanguage110.dll"}
 
     Private Sub mfrmTechFormulaEditorSort_CancelButtonClick(ByVal sender As Object, ByVal e As VTVBA110.FormulaBuilderEventArgs) Handles mfrmTechFormulaEditorSort.CancelButtonClick
         Const sPROC As String = "mfrmTechFormulaEditor_CancelButtonClick"

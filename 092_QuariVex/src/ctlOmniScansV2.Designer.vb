@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ctlOmniScansV2
     Inherits ZenveLor.ctlVB6UserControlBase
 

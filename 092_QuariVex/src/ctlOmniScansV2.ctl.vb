@@ -61,7 +61,8 @@ Partial Public Class ctlOmniScansV2
     Private moListTimeframes As List(Of CPeriod)
     Private moSelectedTimeframe As CPeriod
     Private mnTimeframeFilter As enuTimeframeFilter
-    Private mcolIgnoreFundFields As Specialized.StringCollection
+    ' The fundamental fields the sort menus leave out (none are known: the list that filled it is lost).
+    Private mcolIgnoreFundFields As New Specialized.StringCollection
     ''' <summary>
     ''' This item is WithEvents like the other menu items, so its Click handler stays attached only
     ''' while this field refers to the same MenuItem.

@@ -1,3 +1,4 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmFundamentalRuleEditor
 #Region "Windows Form Designer generated code "
     Private components As System.ComponentModel.IContainer

@@ -50,6 +50,8 @@ Partial Public Class CGDIPlus
     Private ReadOnly mcolDefaults As New Dictionary(Of enuGraphType, Object)
     Private mnLastHandle As Integer
     Private moCurrentBuffer As CBuffer
+    ''' <summary>What a graph paints while Render draws it, with the z-order of its buffer.</summary>
+    Private ReadOnly mcolFrame As New List(Of KeyValuePair(Of enuZOrder, Action(Of Graphics)))
     Private mnCurrentScale As Integer
     Private moSelectedGraph As IOTGraph
     Private mbRendering As Boolean
@@ -101,6 +103,13 @@ Partial Public Class CGDIPlus
         End Get
     End Property
 
+    ''' <summary>What the graphs last drew on the surface (the picture shown).</summary>
+    Public ReadOnly Property Image() As Bitmap
+        Get
+            Return moBitmap
+        End Get
+    End Property
+
     ''' <summary>The Graphics the host paints with (its paint event's); the surface is shown on it while it is set.</summary>
     Public Property GraphicsObject() As Graphics
         Get
@@ -121,6 +130,7 @@ Partial Public Class CGDIPlus
                 moCurrentBuffer = Nothing
                 mnCurrentScale = 0
                 oGraph.Draw(0, 0, moBitmap.Width, moBitmap.Height, 0, 0)
+                PaintFrame()
             Next
             moCurrentBuffer = Nothing
             mnCurrentScale = 0
@@ -308,13 +318,30 @@ Partial Public Class CGDIPlus
     End Sub
 
     ''' <summary>The buffer's shapes are painted onto the surface's bitmap.</summary>
+    ''' <summary>
+    ''' Paints a buffer. While Render draws a graph, the buffers it paints are layered by their
+    ''' z-order (back, middle, front, front-front) once the graph is done, as the chart's picture
+    ''' layered them: the chart paints its bars before its background buffer.
+    ''' </summary>
     Private Sub IOTPicture_DrawBuffer(ByVal lHandle As Integer) Implements IOTPicture.DrawBuffer
         If moBitmapGraphics Is Nothing OrElse Not mcolBuffers.ContainsKey(lHandle) Then Exit Sub
         Dim oBuffer As CBuffer = mcolBuffers(lHandle)
         If Not oBuffer.bEnabled Then Exit Sub
         For Each oShape As Action(Of Graphics) In oBuffer.colShapes
-            oShape(moBitmapGraphics)
+            If mbRendering Then
+                mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(oBuffer.nZOrder, oShape))
+            Else
+                oShape(moBitmapGraphics)
+            End If
         Next
+    End Sub
+
+    ''' <summary>Paints what the graph drew during Render, back to front (in drawing order within a layer).</summary>
+    Private Sub PaintFrame()
+        For Each oItem As KeyValuePair(Of enuZOrder, Action(Of Graphics)) In mcolFrame.OrderBy(Function(o) o.Key).ToList()
+            oItem.Value.Invoke(moBitmapGraphics)
+        Next
+        mcolFrame.Clear()
     End Sub
 
     ''' <summary>The shapes are kept per buffer, not per vertex: the whole buffer is painted.</summary>
@@ -533,6 +560,8 @@ Partial Public Class CGDIPlus
     Private Sub AddShape(ByVal oShape As Action(Of Graphics))
         If Not moCurrentBuffer Is Nothing AndAlso mbBufferDrawing Then
             moCurrentBuffer.colShapes.Add(oShape)
+        ElseIf mbRendering Then
+            mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(enuZOrder.enuZOrderFront, oShape))
         ElseIf Not moBitmapGraphics Is Nothing Then
             oShape(moBitmapGraphics)
         End If

@@ -122,8 +122,12 @@ namespace DevComponents.AdvTree
         }
     }
 
-    public class AdvTree : TreeView
+    public class AdvTree : TreeView, System.ComponentModel.ISupportInitialize
     {
+        /// <summary>The designer's BeginInit/EndInit around the settings: nothing to defer here.</summary>
+        public void BeginInit() { }
+        public void EndInit() { }
+
         public AdvTree()
         {
             DrawMode = TreeViewDrawMode.OwnerDrawText;

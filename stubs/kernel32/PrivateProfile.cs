@@ -24,6 +24,8 @@ namespace Kernel32
 
         static List<string> ReadLines(string file)
         {
+            // No file named: Windows reads win.ini, which holds none of the program's keys.
+            if (file == null) return new List<string>();
             file = NativePath(file);
             return File.Exists(file) ? File.ReadAllLines(file, Ansi).ToList() : new List<string>();
         }

@@ -23,6 +23,8 @@ Public Class COmniDataFolder
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "QuariVex" & Guid.NewGuid().ToString("N"))
     Public ReadOnly DataRoot As String
     Public ReadOnly BatchDownload As New CBatchDownload
+    ''' <summary>Whether the program's global scripts compiled at the start (the scan lists link to them), and the errors.</summary>
+    Public GlobalCompiled As Boolean, GlobalErrors As String
     Private ReadOnly moGateway As New CGatewayServer
     Private ReadOnly moDistribution As Process
 
@@ -50,6 +52,9 @@ Public Class COmniDataFolder
         modAppUtils.AppPath = Folder
         modOTError.InitError(Folder, "QuariVex.log")
         goGlobals = New CGlobals
+        modUtilityMain.goWorld = CMadeWorld.Make()
+        ' The profile's settings (the editor keeps its tree's expanded folders there), in memory.
+        modUtilityMain.goProfileIni = New CIni()
 
         moDistribution = Process.Start(New ProcessStartInfo("mono", ControlChars.Quote & Path.Combine(sProgram, "OmniDataServer.exe") & ControlChars.Quote & " " & nDistributionPort) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         moDistribution.StandardOutput.ReadLine()
@@ -73,6 +78,9 @@ Public Class COmniDataFolder
         Dim oIndicators As New VTIndi110.CIndicatorLib
         VTLanguage110._modIndicators._Initialize(oIndicators)
         Dim oIDE As New VTVBA110.CIDE()
+        Dim sErrors As String = ""
+        GlobalCompiled = oIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors)
+        GlobalErrors = sErrors
 
         Call New CNSDataLib().Initialize(Folder, DataRoot, New VTProcess110.CDPMgr, oIndicators, Nothing)
         Dim oDownload As New CEODNSData
@@ -115,7 +123,8 @@ Public Class COmniDataFolder
         moDistribution.Kill()
         moDistribution.WaitForExit()
         VTVBA110.goIDE.Dispose()
-        Directory.Delete(Folder, True)
+        ' QUARIVEX_KEEP_FOLDER=1 keeps the folder (its QuariVex.log) to look at after a run.
+        If Environment.GetEnvironmentVariable("QUARIVEX_KEEP_FOLDER") Is Nothing Then Directory.Delete(Folder, True)
     End Sub
 
 End Class

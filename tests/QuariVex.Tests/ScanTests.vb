@@ -33,7 +33,15 @@ Public Class ScanTests
             Assert.True(moFolder.BatchDownload.DownloadSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         Next
         moFolder.InitializeOmniScans()
+        ' The symbols database as an OmniData install leaves it: the symbols listed, and the last
+        ' day the user's scans may run on (the end of the made history).
+        Dim oSymbols As CClientDatabase = modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock)
+        For Each sSymbol As String In {"ACME", "BOLT", "CRUX"}
+            oSymbols.CheckAddSymbol(New TypeSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock), True, sSymbol & " Corp")
+        Next
+        modDataGlobal.goDBCD.LastOmniScanEntitledDate("US", enuSymbolType.enuSymbolTypeStock) = #12/29/2023#
 
+        Assert.True(moFolder.GlobalCompiled, moFolder.GlobalErrors)
         Dim oScans As New CTechnicalScans(enuSymbolType.enuSymbolTypeStock)
         Assert.True(oScans.SaveFormulaToVBAPath("MadeScan", CTechnicalScans.enuScanFormulaType.enuTechnicalFormula, "MadeScan_1", "Close > Average(Close, 10)"))
         Dim sErrors As String = ""
@@ -42,12 +50,20 @@ Public Class ScanTests
 
         Dim oFormula As New CVBATechnicalFormula("MadeScan_1")
         Try
+            Assert.True(oFormula.Compiled)
             ' On the made history: ACME's and CRUX's last closes are above their 10-bar average,
             ' BOLT's below.
             Dim abExpected() As Boolean = {CloseAboveAverage("ACME"), CloseAboveAverage("BOLT"), CloseAboveAverage("CRUX")}
             Assert.Equal({True, False, True}, abExpected)
             Dim abEvaluated() As Boolean = New String() {"ACME", "BOLT", "CRUX"}.Select(Function(s) oScans.Evaluate(New TypeSymbol(s, "US", "NYSE", enuSymbolType.enuSymbolTypeStock), oFormula)).ToArray()
             Assert.Equal(abExpected, abEvaluated)
+
+            ' The evaluations read the scans' cache (built at the first one): the last 250 bars of
+            ' each symbol's history.
+            Dim oDP As COTDPBase = Nothing
+            Assert.True(oScans.LoadDPData(New TypeSymbol("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock), 250, False, oDP))
+            Assert.Equal(250, oDP.NumRec)
+            Assert.Equal(#12/29/2023#, oDP.Date(oDP.NumRec - 1).Date)
         Finally
             oFormula.Dispose()
         End Try

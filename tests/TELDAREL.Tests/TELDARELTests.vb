@@ -70,6 +70,8 @@ Public Class TELDARELTests
         Directory.CreateDirectory(Path.Combine(sDir, "Database"))
         File.WriteAllText(Path.Combine(sDir, "Database", "VTWeb.INI"), "[OmniData]" & vbCrLf & "Gateway1=127.0.0.1:" & nGatewayPort & vbCrLf)
         VelnoMex.modAppUtils.AppPath = sDir
+        ' The login records the entitlements in the program's globals, which the program makes at start.
+        VelnoMex.modUtilityMain.goGlobals = New VelnoMex.CGlobals
         modOTError.InitError(sDir, "TELDAREL.log")
         anPorts(Array.IndexOf(CGatewayServer.PortKeys, "AnalyticsPort")) = mnAnalyticsPort
         moGateway.Start(nGatewayPort, anPorts)

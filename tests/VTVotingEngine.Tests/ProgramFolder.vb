@@ -25,7 +25,30 @@ Friend Module ProgramFolder
         Return Shipped("tests", "VTVotingEngine.MadePlugin", "bin", "Debug", "MadePlugin.dll")
     End Function
 
+    Private mbResolver As Boolean
+
+    ''' <summary>
+    ''' The program finds the libraries of Dlls\ and Plugins\ through the probing path of its
+    ''' App.config; the test runner has none, so a plug-in's own references (one plug-in file
+    ''' naming another) are found there the same way.
+    ''' </summary>
+    Private Function Probe(ByVal sender As Object, ByVal e As ResolveEventArgs) As Reflection.Assembly
+        Dim sName As String = New Reflection.AssemblyName(e.Name).Name
+        For Each sFolder As String In New String() {"Dlls", "Plugins"}
+            Dim sFile As String = Path.Combine(msDir, sFolder, sName & ".dll")
+            If File.Exists(sFile) Then Return Reflection.Assembly.LoadFrom(sFile)
+        Next
+        ' The program's libraries this test does not build itself (other parts' Dlls\).
+        Dim sShipped As String = Shipped("out", "Dlls", sName & ".dll")
+        If File.Exists(sShipped) Then Return Reflection.Assembly.LoadFrom(sShipped)
+        Return Nothing
+    End Function
+
     Friend Sub NewFolder()
+        If Not mbResolver Then
+            AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf Probe
+            mbResolver = True
+        End If
         msDir = Path.Combine(Path.GetTempPath(), "votingengine-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(msDir, "Plugins"))
         Directory.CreateDirectory(Path.Combine(msDir, "Bitmaps"))

@@ -1,0 +1,138 @@
+Option Strict Off
+Option Explicit On
+
+Imports VTProcess110
+
+''' <summary>
+''' The focus list: the profile's symbols in a grid on the main window's panel, a row a symbol,
+''' grouped by their group, with the columns the profile shows (its Columns settings: the symbol's
+''' name, exchange and the last bar's prices by default). A double click charts the symbol; the
+''' right button opens the list's popup menu, or on a heading the columns' menu.
+''' </summary>
+Friend Class CFocusList
+
+    ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice"}
+    Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
+
+    Private ReadOnly moMain As CVTMain
+    Private WithEvents moGrid As DataGridView
+
+    Friend Sub New(ByVal oMain As CVTMain)
+        moMain = oMain
+    End Sub
+
+    Friend Shared Function IsDefaultColumn(ByVal sColumn As String) As Boolean
+        Return masDefaultColumns.Contains(sColumn)
+    End Function
+
+    ''' <summary>The grid on the main window's panel (made on first use).</summary>
+    Private Function Grid() As DataGridView
+        If Not moGrid Is Nothing AndAlso Not moGrid.IsDisposed Then Return moGrid
+        Dim oPanel As Control = Control.FromHandle(New IntPtr(goMainWindow.Handle))
+        If oPanel Is Nothing Then Return Nothing
+        moGrid = New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
+                                        .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .RowHeadersVisible = False,
+                                        .BackgroundColor = Drawing.SystemColors.Window, .Name = "FocusList"}
+        oPanel.Controls.Add(moGrid)
+        Return moGrid
+    End Function
+
+    ''' <summary>The list shows the profile's symbols anew (only when the View menu shows it).</summary>
+    Friend Sub Refresh()
+        Dim oGrid As DataGridView = Grid()
+        If oGrid Is Nothing Then Exit Sub
+        oGrid.Visible = CType(moMain.Launch, IOTProcessCallback).FLVisible
+        If Not oGrid.Visible Then Exit Sub
+        Dim colColumns As List(Of String) = masColumns.Where(Function(s) goProfileIni.LoadData("Columns", s, IsDefaultColumn(s))).ToList()
+        oGrid.Columns.Clear()
+        oGrid.Rows.Clear()
+        oGrid.Columns.Add("Group", TL("Group"))
+        oGrid.Columns.Add("Symbol", TL("Symbol"))
+        For Each sColumn As String In colColumns
+            oGrid.Columns.Add(sColumn, TL(sColumn))
+            oGrid.Columns(sColumn).Width = CInt(goProfileIni.LoadData("ColumnWidths", sColumn, "80"))
+        Next
+        Dim sGroup As String = CType(goWorld, CWorld).SelectedGroup
+        Dim atSymbols() As tSymbol = Nothing
+        goWorld.GetAllSymbols(atSymbols)
+        For Each tSymbol As tSymbol In atSymbols
+            If moMain.UI.mnuViewList2Checked AndAlso Len(sGroup) > 0 AndAlso String.Compare(tSymbol.sGroup, sGroup, True) <> 0 Then Continue For
+            Dim aoValues As New List(Of Object) From {tSymbol.sGroup, tSymbol.sSymbol}
+            Dim oData As CRTData = modMain.goDataServer.GetReference(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, Nothing)
+            Dim oDP As IOTDP = If(oData Is Nothing, Nothing, oData.DPObject(enuPeriodicity.enuPeriodDaily, 1))
+            For Each sColumn As String In colColumns
+                aoValues.Add(Value(sColumn, tSymbol, oDP))
+            Next
+            If Not oData Is Nothing Then modMain.goDataServer.FreeReference(oData, Nothing)
+            oGrid.Rows.Add(aoValues.ToArray())
+        Next
+    End Sub
+
+    ''' <summary>A column's value for the symbol: its own fields, or its last daily bar's.</summary>
+    Private Shared Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object
+        Select Case sColumn
+            Case "Name" : Return tSymbol.sName
+            Case "Exchange" : Return tSymbol.sExchange
+        End Select
+        If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return String.Empty
+        Dim nLast As Integer = oDP.NumRec - 1
+        Dim fPrev As Single = If(nLast > 0, oDP.Close(nLast - 1), oDP.Close(nLast))
+        Select Case sColumn
+            Case "Close", "LastPrice" : Return oDP.Close(nLast)
+            Case "Open" : Return oDP.Open(nLast)
+            Case "High" : Return oDP.High(nLast)
+            Case "Low" : Return oDP.Low(nLast)
+            Case "Volume" : Return oDP.Volume(nLast)
+            Case "PrevClose" : Return fPrev
+            Case "Net" : Return Math.Round(oDP.Close(nLast) - fPrev, 2)
+            Case "NetPct" : Return If(fPrev = 0, 0, Math.Round(100 * (oDP.Close(nLast) - fPrev) / fPrev, 2))
+            Case "Bars" : Return oDP.NumRec
+            Case "52High" : Return Enumerable.Range(Math.Max(0, nLast - 251), Math.Min(252, oDP.NumRec)).Max(Function(n) oDP.High(n))
+            Case "52Low" : Return Enumerable.Range(Math.Max(0, nLast - 251), Math.Min(252, oDP.NumRec)).Min(Function(n) oDP.Low(n))
+        End Select
+        Return String.Empty
+    End Function
+
+    ''' <summary>The selected row's symbol (an empty one when none is selected).</summary>
+    Friend ReadOnly Property SelectedSymbol() As tSymbol
+        Get
+            If moGrid Is Nothing OrElse moGrid.CurrentRow Is Nothing Then Return New tSymbol
+            Dim tSymbol As tSymbol
+            moMain.ResolveSymbol(CStr(moGrid.CurrentRow.Cells("Symbol").Value), tSymbol)
+            Return tSymbol
+        End Get
+    End Property
+
+    Friend Function SelectSymbol(ByVal sSymbol As String) As Boolean
+        Dim oGrid As DataGridView = Grid()
+        If oGrid Is Nothing Then Return False
+        For Each oRow As DataGridViewRow In oGrid.Rows
+            If String.Compare(CStr(oRow.Cells("Symbol").Value), Trim(sSymbol), True) = 0 Then
+                oGrid.CurrentCell = oRow.Cells("Symbol")
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    Private Sub moGrid_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles moGrid.CellDoubleClick
+        If e.RowIndex < 0 Then Exit Sub
+        CType(moMain, IVTMDIMain).ReplaceChart(CStr(moGrid.Rows(e.RowIndex).Cells("Symbol").Value), True, False)
+    End Sub
+
+    ''' <summary>The right button: the columns' menu on a heading, the list's menu on a row (its group selected).</summary>
+    Private Sub moGrid_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles moGrid.CellMouseClick, moGrid.ColumnHeaderMouseClick
+        If e.Button <> MouseButtons.Right Then Exit Sub
+        Dim oPopup As IVTMDIMainUIPopup = TryCast(moMain.UI, IVTMDIMainUIPopup)
+        If oPopup Is Nothing Then Exit Sub
+        If e.RowIndex < 0 Then
+            If e.ColumnIndex >= 0 Then moMain.mcolFocusListColumnClicked = moGrid.Columns(e.ColumnIndex).Name
+            oPopup.PopupColumnsMenu()
+        Else
+            moGrid.CurrentCell = moGrid.Rows(e.RowIndex).Cells(Math.Max(0, e.ColumnIndex))
+            CType(goWorld, CWorld).SelectedGroup = If(e.ColumnIndex = 0, CStr(moGrid.Rows(e.RowIndex).Cells("Group").Value), String.Empty)
+            oPopup.PopupFLMenu()
+        End If
+    End Sub
+End Class

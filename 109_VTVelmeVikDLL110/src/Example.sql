@@ -1,0 +1,14 @@
+-- The example profile PROFILES\Default.vtp (made from Profile.sql, then this): a stocks profile
+-- whose market date is fixed at the end of its made data (2023-12-29), with the made symbol ACME
+-- of Data\ACME.csv (made daily bars of 2023, read by the text-file loader) in the group Made.
+BEGIN;
+
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataString]) VALUES ('Description', 'Type', 4, 'Stocks');
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataString]) VALUES ('Description', 'Mode', 4, 'RT');
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataString]) VALUES ('Description', 'Description', 4, 'Example profile with a made symbol');
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Time Periods', 'FixedMarketDate', 1, -1);
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataDate]) VALUES ('Time Periods', 'MarketDate', 2, '2023-12-29 16:00:00');
+
+INSERT INTO [FocusList] VALUES ('ACME', 'US', 'NYSE', 1, 'Acme Made Industries', 'Made', 0, 'CSV', 'Data\ACME.csv');
+
+COMMIT;

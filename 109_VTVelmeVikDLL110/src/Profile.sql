@@ -1,0 +1,18 @@
+-- Database\Profile_Install.vtp, the empty profile a new profile starts from (PROFILES\name.vtp);
+-- a Jet database, kept as the Jet stand-in's SQLite file. Ini holds the profile's settings (CIni's
+-- table), FocusList its symbols (a row a symbol: its group in NVIndustry and the data source its
+-- bars come from), PeriodSettings its timeframes (empty: the daily one is made when it opens).
+BEGIN;
+
+CREATE TABLE [Ini] ([Section] TEXT(255) NOT NULL COLLATE NOCASE, [Item] TEXT(255) NOT NULL COLLATE NOCASE, [Type] INT NOT NULL, [Description] TEXT(255) COLLATE NOCASE,
+    [DataBoolean] BIT, [DataDate] DATETIME, [DataLong] INT, [DataString] LONGTEXT COLLATE NOCASE, [DataSingle] REAL, [DataDouble] DOUBLE,
+    [DataCurrency] CURRENCY, [DataBlob] LONGBLOB, CONSTRAINT [PrimaryKey] PRIMARY KEY ([Section], [Item]));
+
+CREATE TABLE [FocusList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(10) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [Type] SMALLINT, [Name] TEXT(255) COLLATE NOCASE,
+    [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE);
+
+CREATE TABLE [PeriodSettings] ([Periodicity] SMALLINT, [Compression] SMALLINT, [BasePeriodicity] SMALLINT, [BaseCompression] SMALLINT,
+    [AdvisorThresholdPct] REAL, [votingTolerance] REAL, [enableGoodSys] SMALLINT, [maxGoodSys] SMALLINT, [MinSigForGoodSys] SMALLINT,
+    [Use] SMALLINT, [Bars] INT, [LastBars] INT, [Description] TEXT(255) COLLATE NOCASE, [Parameters] LONGTEXT);
+
+COMMIT;

@@ -1,0 +1,41 @@
+Imports CyraLia
+
+''' <summary>
+''' Edit > Symbol List (frmSymbolList): the form opens as the program opens it and initialises
+''' (its Load handler is joined now): the data sources the process layer names, the countries and
+''' the lists of the chosen source, and the profile's focus list.
+''' </summary>
+Public Class SymbolListTests
+
+    <Fact>
+    Public Sub SymbolListOpensWithTheDataSourcesAndLists()
+        NewFolder()
+        ' The symbols database's list of lists, which the scans' list manager (092) makes in it.
+        goGlobals.gdbSymbols.Execute("CREATE TABLE Lists (ListID LONG, DisplayName TEXT(64), TableName TEXT(64), TotalCount LONG)")
+        goGlobals.gdbSymbols.Execute("INSERT INTO Lists (ListID, DisplayName, TableName, TotalCount) VALUES (1, 'Technology', 'FocusListTechnology', 0)")
+        goGlobals.gdbSymbols.Execute("CREATE TABLE FocusListTechnology (Symbol TEXT(20), Country TEXT(10), Exchange TEXT(50), SymbolType SHORT, Name TEXT(100), NVIndustry TEXT(100))")
+        goGlobals.gdbSymbols.Execute("INSERT INTO FocusListTechnology VALUES ('IBM', 'US', 'NYSE', 1, 'International Business Machines', 'Computers')")
+        goGlobals.gdbSymbols.Execute("INSERT INTO FocusListTechnology VALUES ('MSFT', 'US', 'NASDAQ', 1, 'Microsoft', 'Software')")
+        Dim oLoadSave As INSLoadSave = MadeObject(Of INSLoadSave).Make("VendorName", "Dalriza", "DirectoryBased", False)
+        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("GetLoadSaveDataSources", New String() {"Dalriza"}, "GetLoadSave", oLoadSave)
+        Dim asSources As New List(Of String), asLists As New List(Of String)
+        Dim bLoaded As Boolean
+        WhenShown(Of frmSymbolList)(Sub(f)
+                                        bLoaded = True
+                                        For Each o As Object In f.cmbDataSource.Items
+                                            asSources.Add(CStr(o))
+                                        Next
+                                        For Each o As Object In f.cmbList.Items
+                                            asLists.Add(CStr(o))
+                                        Next
+                                        f.Close()
+                                    End Sub)
+        Dim oForm As New frmSymbolList
+        oForm.ShowForm()
+        Assert.True(bLoaded)
+        Assert.NotEmpty(asSources)
+        Assert.Contains("Technology", asLists)
+        Assert.Equal("", LoggedErrors())
+    End Sub
+
+End Class
