@@ -555,7 +555,11 @@ Imports VelnoMex.CStrategyBlockUtils
 #End Region
 
 #Region "Private Methods"
-    Private Sub New()
+    ''' <summary>
+    ''' A new block with its default settings: CBlockClassicARM2R2Voting holds one, and the
+    ''' loader creates each strategy block by its name.
+    ''' </summary>
+    Public Sub New()
         Try
 
             ' The tolerance comes from goSecurity when it exists, and otherwise stays 0.

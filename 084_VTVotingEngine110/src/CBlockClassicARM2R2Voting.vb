@@ -26,6 +26,7 @@ Imports OleDb
     ''' </summary>
     Public Sub New()
         moVote = New CBlockVoting
+        moARM2R2 = New CBlockARM2R2
     End Sub
 
     ''' <summary>

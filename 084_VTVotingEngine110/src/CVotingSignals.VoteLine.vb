@@ -160,7 +160,8 @@ Partial Public Class CVotingSignals
             oCopy.nTickCount = nTickCount
             oCopy.tStats = tStats
             If bVote Then
-                tVoteLine.CopyTo(oCopy.tVoteLine)
+                ' A period that holds only tracks (a systems block's) has no vote line yet.
+                If tVoteLine.anSig IsNot Nothing Then tVoteLine.CopyTo(oCopy.tVoteLine)
                 If anLongScore IsNot Nothing Then oCopy.anLongScore = CType(anLongScore.Clone(), Short())
                 If anShortScore IsNot Nothing Then oCopy.anShortScore = CType(anShortScore.Clone(), Short())
                 oCopy.nNumOrders = nNumOrders
