@@ -15,7 +15,6 @@ Partial Public Class CDataServer
 
     Private moRTProvider As RTManager
     Private moUI As IOTUIDataServer
-    Private moRTLoadSave As INSLoadSave
     Private moOTWeb As VTWeb110.CWebComm
 
     ''' <summary>
@@ -62,12 +61,20 @@ Partial Public Class CDataServer
         moRTProvider = New RTManager
         moRTProvider.EventsSubscribe(Me)
         moOTWeb = New VTWeb110.CWebComm
-        moRTLoadSave = goOTProcessCallback?.GetLoadSave(NATIVEDATASOURCE, String.Empty)
         mbLogRTStats = CIni.LoadStringBooleanFromIni(modAppUtils.AppPath & "\DEBUG.INI", "RTTracing", "LogRTStats", False)
         mnLogInterval = CInt(Val(CIni.LoadStringFromIni(modAppUtils.AppPath & "\DEBUG.INI", "RTTracing", "LogInterval", "5")))
         If mnLogInterval < 1 Then mnLogInterval = 5
         InitializeSymbolsToTrace()
     End Sub
+
+    ''' <summary>
+    ''' The store of the real-time data (the native source), as the program hands it out.
+    ''' </summary>
+    Private ReadOnly Property moRTLoadSave() As INSLoadSave
+        Get
+            Return goOTProcessCallback.GetLoadSave(NATIVEDATASOURCE, String.Empty)
+        End Get
+    End Property
 
     ''' <summary>
     ''' The counterpart of RecordLogin: reports the session's length, symbol count, symbol types and

@@ -85,7 +85,7 @@ Partial Public Class CTransform
     Private mcolClockData As New SortedList(Of Date, Single)
 
     Private mcolClocks As New SortedList(Of String, CLeadingIndicator)(StringComparer.CurrentCultureIgnoreCase)
-    Private moFLGroupClocks As New Dictionary(Of CPeriod, FLGroupClock)
+    Private moFLGroupClocks As New SortedList(Of CPeriod, FLGroupClock)
     Private mcolMultiplier As New SortedList(Of String, SortedList(Of String, Single))
     Private mcolSumMultiplier As New SortedList(Of String, Single)
     Private mcolQueuedTransforms As New List(Of String)

@@ -17,6 +17,10 @@ Imports System.Runtime.InteropServices
 		enuCash = 1
 		enuMargin = 2
 		enuGame = 3
+		' A live broker's own account, and its paper-trading (demo) account (016 and 078 tell them by
+		' the broker's account names).
+		enuLive = 4
+		enuPaperLive = 5
 	End Enum
 
 	<Guid("839FC44A-58AB-4EF9-B989-A7BE78607FF0")> Enum enuTransactionType

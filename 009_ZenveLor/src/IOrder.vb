@@ -92,6 +92,8 @@ Public Interface IOrder
         enuGTC
         enuIOC
         enuOPG
+        ' Good till a date (099 CTKUtils reads the DalveDex code "2" as it).
+        enuGTD
     End Enum
 
     ''' <summary>

@@ -56,4 +56,12 @@ Public Enum enuMode
     nMODE_DEALPRINTING
     nMODE_ELEMENTS
     nMODE_PRINTING
+    ' The editions' own modes that 100 VTTradeThrottle110 tests for (equity, forex and gold
+    ' editions, their replays, production); never entered here.
+    Equity
+    Forex
+    Gold
+    EquityReplay
+    OptionsReplay
+    ModeProduction
 End Enum

@@ -114,6 +114,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
                     IO.File.Delete(sPath)
                 End If
                 ' MoveTo throws when the target exists, hence the guard above that clears sPath.
+                oFICmp.Refresh()
                 oFICmp.MoveTo(sPath)
 
                 nLabel = FINALIZE
@@ -141,6 +142,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
                         Log("DBCompact (II): The file " & sPath & " should not exist after renaming it to .OLD")
                         IO.File.Delete(sPath)
                     End If
+                    oFIOld.Refresh()
                     oFIOld.MoveTo(sPath)
                 End If
             End Try

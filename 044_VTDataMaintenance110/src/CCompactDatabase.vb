@@ -100,7 +100,7 @@ Public Class CCompactDatabase
             Threading.Thread.ResetAbort()
             ' This is thrown from a Catch clause, so it propagates to the thread's general handler
             ' and stops the remaining files.
-            Throw New CNSException(enuNSError.AbortException, String.Format("Compact Database {0} Aborted", sDBPath))
+            Throw New CNSException(enuNSError.enuUserAbort, String.Format("Compact Database {0} Aborted", sDBPath))
         Catch oEx As Exception
             ZenveLor.modOTError.Log(String.Format("Compact database {0} failed.{1}{2}", sDBPath, vbCrLf, oEx.ToString))
         End Try
@@ -139,7 +139,7 @@ Public Class CCompactDatabase
                 ' CompactDatabaseInternal's general handler. It is logged there and the next file
                 ' is processed.
                 Threading.Thread.ResetAbort()
-                Throw New CNSException(enuNSError.AbortException, String.Format("Compact Database {0} Aborted", sDBPath))
+                Throw New CNSException(enuNSError.enuUserAbort, String.Format("Compact Database {0} Aborted", sDBPath))
             Finally
 
                 If oIni IsNot Nothing Then
@@ -189,6 +189,7 @@ Public Class CCompactDatabase
                 nLabel = 3
                 ' If moving the compacted copy in fails, nLabel 3 makes the handler rename the
                 ' .old file back to the original path.
+                oFInfoTmp.Refresh()
                 oFInfoTmp.MoveTo(sPath)
 
                 nLabel = 4
@@ -212,6 +213,7 @@ Public Class CCompactDatabase
             End If
 
             If nLabel = 3 Then
+                oFInfoOld.Refresh()
                 oFInfoOld.MoveTo(sPath)
             End If
            

@@ -38,8 +38,8 @@ Public Class CUpdateHistory
         Dim bOMFSymbols() As Boolean
         Dim bRecalcSymbols() As Boolean
 
-        eSymbolTypes(0) = enuSymbolType.Stock
-        eSymbolTypes(1) = enuSymbolType.Fund
+        eSymbolTypes(0) = enuSymbolType.enuSymbolTypeStock
+        eSymbolTypes(1) = enuSymbolType.enuSymbolTypeFund
 
         ReDim bOMFSymbols(1)
         bOMFSymbols(0) = False
@@ -76,8 +76,8 @@ Public Class CUpdateHistory
         Try
             'Check if there are enough files to update history
             'we don't need to worry if OmniData CD (has enough file) has already been tested
-            oFileDB.GetFileInfo(enuFileType.QuoteFile, gsUS, enuSymbolType.Stock, Nothing, False, Nothing, nNumStockFiles)
-            oFileDB.GetFileInfo(enuFileType.QuoteFile, gsUS, enuSymbolType.Fund, Nothing, False, Nothing, nNumFundFiles)
+            oFileDB.GetFileInfo(enuFileType.enuQuote, gsUS, enuSymbolType.enuSymbolTypeStock, Nothing, False, Nothing, nNumStockFiles)
+            oFileDB.GetFileInfo(enuFileType.enuQuote, gsUS, enuSymbolType.enuSymbolTypeFund, Nothing, False, Nothing, nNumFundFiles)
         Finally
             oFileDB.Terminate()
         End Try
@@ -90,7 +90,7 @@ Public Class CUpdateHistory
         ' Either type reaching MAX_NUM_QUOTE_FILES is enough. For example, 0 stock files and the
         ' maximum of fund files still counts as enough.
         moBatchDownload.Initialize(msDataPath, "", "", Not bEnoughFiles)
-        moOmniScans.Initialize("", enuSymbolType.Stock, True)
+        moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, True)
         ' Only stocks follow the OmniScan entitlement; funds stay False.
         bOMFSymbols(0) = gbOmniScanEntitled
 
@@ -99,11 +99,11 @@ Public Class CUpdateHistory
             ' UserAbortedProcess is logged by MainThread as a user abort, not sent as an error
             ' report.
             If MustStop Then
-                Throw New CNSException(enuNSError.UserAbortedProcess, "UpdateHistory aborted")
+                Throw New CNSException(enuNSError.enuUserAbort, "UpdateHistory aborted")
             End If
-            Dim nNumCacheFilesCorrupted As Integer = moBatchDownload.FixOmniScanCache(gsUS, enuSymbolType.Stock)
+            Dim nNumCacheFilesCorrupted As Integer = moBatchDownload.FixOmniScanCache(gsUS, enuSymbolType.enuSymbolTypeStock)
             If MustStop Then
-                Throw New CNSException(enuNSError.UserAbortedProcess, "UpdateHistory aborted")
+                Throw New CNSException(enuNSError.enuUserAbort, "UpdateHistory aborted")
             End If
             If bEnoughFiles Then
                 moBatchDownload.UpdateHistory(eSymbolTypes, bOMFSymbols, bRecalcSymbols, True, eSymbolTypes.Length, mbSilent, mbForceUpdate, True)
@@ -114,9 +114,9 @@ Public Class CUpdateHistory
             ' Raised after the history update so the update still runs. The error makes MainThread
             ' submit a report with the count of repaired symbols.
             If nNumCacheFilesCorrupted > 0 Then
-                Dim oserverdate As DateTime = goDBCD.LastHistDate(gsUS, enuSymbolType.Stock)
+                Dim oserverdate As DateTime = goDBCD.LastHistDate(gsUS, enuSymbolType.enuSymbolTypeStock)
                 Dim oDate As Date = oserverdate.Date
-                Throw New CNSException(enuNSError.CorruptedOmniDataCacheFiles, String.Format("CD={0}. OmniScan Cache file corrupted (fixed {1} symbols)", CFileDatabase.DateFormatToUS(oDate), nNumCacheFilesCorrupted))
+                Throw New CNSException(enuNSError.enuBadData, String.Format("CD={0}. OmniScan Cache file corrupted (fixed {1} symbols)", CFileDatabase.DateFormatToUS(oDate), nNumCacheFilesCorrupted))
             End If
         Catch ex As CNSException
             CThreadPool.LastErrNumber = ex.ErrorCode

@@ -17,6 +17,9 @@ Module modPrilaVikMaintenance
     Private moBaseLib As New ZenveLor.CBaseLib
     Private moUtils As New CUtility
 
+    ' The country whose OmniData databases the jobs maintain.
+    Friend Const gsUS As String = "US"
+
     Private msLogFile As String
     Private msDalrizaIni As String
     Private mbShutdown As Boolean
@@ -191,7 +194,7 @@ Module modPrilaVikMaintenance
                 Log("Data Maintenance Process interrupted: System Shutdown.")
             ElseIf CThreadPool.HasErrors Then
                 oException = CNSException.GetInnerException(CThreadPool.LastException)
-                If CNSException.IsNSException(oException, enuNSError.UserAbortedProcess) Then
+                If CNSException.IsNSException(oException, enuNSError.enuUserAbort) Then
                     Log("Data Maintenance Process Interrupted: User aborted the process.")
                 Else
                     LogError(oException, CThreadPool.LastErrNumber, oException.Message, True)
@@ -205,7 +208,7 @@ Module modPrilaVikMaintenance
         Catch ex As Exception
             CThreadPool.Terminate()
             moPrilaVikLib.Terminate()
-            If CNSException.IsNSException(oException, enuNSError.UserAbortedProcess) Then
+            If CNSException.IsNSException(oException, enuNSError.enuUserAbort) Then
                 Log("Data Maintenance Process Interrupted: User aborted the process.")
             Else
                 LogError(ex, Err.Number, Err.Description, True)
@@ -351,7 +354,7 @@ Module modPrilaVikMaintenance
         Dim sOmniDataPath As String = AppPath
         ' Strips the last folder of AppPath and adds a sibling "OmniData" folder. Example:
         ' "C:\Apps\Main" gives "C:\Apps\OmniData".
-        Do Until Right$(sOmniDataPath, 1) = "\" 'remove dalriza\
+        Do Until Right$(sOmniDataPath, 1) = "\" OrElse Right$(sOmniDataPath, 1) = IO.Path.DirectorySeparatorChar 'remove dalriza\
             sOmniDataPath = Left$(sOmniDataPath, Len(sOmniDataPath) - 1)
         Loop
         GetDefaultOmniDataPath = sOmniDataPath & "OmniData"

@@ -363,6 +363,7 @@ Public NotInheritable Class CVBAFilter
         ' Without the reset, a recompile would stack new registrations on the old ones.
         If Not (mdelInit Is Nothing) Then
             Call ResetParameters()
+            Call ResetLines()
             mdelInit.Invoke(Me)
         End If
     End Sub

@@ -28,4 +28,9 @@ Public Module modVBA
         Return nParamID < oPlottable.NumParameters AndAlso String.Equals(oPlottable.ParameterName(nParamID), sName, StringComparison.OrdinalIgnoreCase)
     End Function
 
+    ''' <summary>Starts the error log this library writes to (044 calls it at its start).</summary>
+    Public Sub InitError(ByVal sPath As String, ByVal sLogFileName As String)
+        ZenveLor.modOTError.InitError(sPath, sLogFileName)
+    End Sub
+
 End Module

@@ -25,7 +25,7 @@ Partial Public Class CBrokerManager
 			 IOTVBAScriptNotify
 
 #Region "Member Variables"
-	Private mcolBrokers As IBrokerClientCollection
+	Private mcolBrokers As IBrokerClientCollection = New CBrokerClientCollection
 	''' <summary>
 	''' The client used in the normal mode. It is Nothing from a disconnect in
 	''' SetDefaultBrokerInternal until the next successful connect.
@@ -1105,7 +1105,10 @@ Partial Public Class CBrokerManager
 
 		'If this object is in DalrizaInternal = true and simulation mode 
 		'Allow the transfer to Elite 
-		If goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LAB_MODE Then
+		If moDefaultClient.DefaultAccount Is Nothing Then
+			' A broker without accounts yet (a new paper broker) trades nothing into Elite.
+			Me.mbTradingIntoElite = False
+		ElseIf goGlobals.DalrizaInternal = True AndAlso goGlobals.Mode = enuMode.LAB_MODE Then
 			Dim sIniFile As String
 
 			sIniFile = UserAppPath & "\Debug.INI"
@@ -2693,6 +2696,13 @@ Partial Public Class CBrokerManager
 		'Parameters: bUIEvent -- called from the user interface
 		'Returns: True if any elite account is connected
 		'*******************************************************************************
+
+		' Before CreateEliteTraderDeferred has made the Elite Trader manager (the engine's own
+		' start connects the default broker first), no account trades into Elite.
+		If moEliteTraderManager Is Nothing Then
+			mlistEliteAccounts = New SortedList(Of String, Integer)
+			Return False
+		End If
 
 		WaitCreateEliteTrader()
 

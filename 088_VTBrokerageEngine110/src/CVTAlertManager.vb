@@ -521,7 +521,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             ' Unknown IDs are ignored. The alert is saved and listeners told only when the
             ' acknowledged state actually changes.
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
-            Dim oAlert As CVTAlert = CType(mcolAlerts.Item(nAlertID), CVTAlert)
+            Dim oAlert As CVTAlert = CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
             If Not oAlert.Acknowledged Then
                 oAlert.Acknowledged = True
                 SaveAlert(oAlert)
@@ -606,7 +606,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         Try
 
-            Return CType(mcolAlerts.Item(nAlertID), CVTAlert)
+            Return CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCallStack, False)
@@ -673,7 +673,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
                 Exit Sub
             End If
 
-            Dim oAlert As CVTAlert = CType(mcolAlerts.Item(nAlertID), CVTAlert)
+            Dim oAlert As CVTAlert = CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
             Dim bAccepted As Boolean
             Dim oDialog As frmEditAlert
             Dim oResult As System.Windows.Forms.DialogResult
@@ -704,7 +704,7 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         Try
 
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
-            oAlert = CType(mcolAlerts.Item(nAlertID), CVTAlert)
+            oAlert = CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
             ' With bands and manual calculation, the caller's direction is applied before the line
             ' is edited. With automatic calculation, the computed direction is handed back
             ' afterwards.
@@ -734,9 +734,9 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
             ' Unknown IDs are ignored. The row is deleted and the alert dropped from memory, then
             ' unsubscribed from data for its symbol.
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
-            oAlert = CType(mcolAlerts.Item(nAlertID), CVTAlert)
+            oAlert = CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
             DeleteAlert(oAlert)
-            mcolAlerts.Remove(nAlertID)
+            mcolAlerts.Remove(CObj(nAlertID))
             moDataManager.UnNotify(oAlert.Symbol, oAlert.Country, oAlert.Exchange, oAlert.SymbolType, oAlert)
             RaiseEvent AlertsChanged(mcolAlerts)
 

@@ -14,7 +14,7 @@ Partial Public Class CBatchDownload
     ''' <summary>
     ''' Quote history file count at which compaction is required, before the margin is added.
     ''' </summary>
-    Private Shared ReadOnly MAX_NUM_QUOTE_FILES As Integer = 35
+    Public Shared ReadOnly MAX_NUM_QUOTE_FILES As Integer = 35
     ''' <summary>
     ''' Slack added to MAX_NUM_QUOTE_FILES before InitializeSymbolType asks for maintenance.
     ''' </summary>

@@ -10,10 +10,10 @@ Imports VTProcess110
 ''' </summary>
 Public Class FeedTests
 
-    Private Shared Sub WaitFor(ByVal oCondition As Func(Of Boolean))
+    Private Shared Sub WaitFor(ByVal sWhat As String, ByVal oCondition As Func(Of Boolean))
         Dim dUntil As Date = Now.AddSeconds(30)
         Do Until oCondition()
-            Assert.True(Now < dUntil, "Timed out; the log: " & ErrorLog())
+            Assert.True(Now < dUntil, "Timed out waiting for " & sWhat & "; the log: " & ErrorLog())
             System.Windows.Forms.Application.DoEvents()
             Thread.Sleep(20)
         Loop
@@ -34,16 +34,22 @@ Public Class FeedTests
             Dim sFeed As String = GetType(RTNanexx).Assembly.Location
             oServer.CreateObject(New Uri(msDir & "/").MakeRelativeUri(New Uri(sFeed)).ToString().Replace("/", "\"), "RTNanexx")
             oServer.InitializeRealtimeDirect("", "user", "password", 30)
-            WaitFor(Function() oServer.RTConnected())
+            WaitFor("the login", Function() oServer.RTConnected())
 
             Dim oData As CRTData = oServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
             Assert.NotEqual(0, oData.Handle)
             Dim oDP As IOTDP = oData.DPObject(enuPeriodicity.enuPeriodDaily, 1)
-            WaitFor(Function() oData.GetRTFieldDouble(enuField.enuFieldLast) > 0 AndAlso oDP.NumRec > 0 AndAlso oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
+            ' The daily history, as the program's data queue asks for it; trades wait for it.
+            oServer.RequestData(oData, Date.Today.AddDays(-30), Date.Today, 0, enuPeriodicity.enuPeriodDaily, 1)
+            WaitFor("the history", Function() oData.DataLoadDone)
+            Dim nBars As Integer = oDP.NumRec
+            Assert.True(nBars > 0, ErrorLog())
 
-            ' Today's bar closes at the last trade and spans every trade of the day so far.
+            ' A trade after the history: today's bar closes at it and spans it.
+            WaitFor("a trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) <> Date.MinValue AndAlso oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
             Dim fLast As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast))
-            Assert.Equal(oDP.TradePeriodPC.MakeTradeDate(oData.GetRTFieldDate(enuField.enuFieldTradeTime)), oDP.Date(oDP.NumRec - 1))
+            Assert.Equal(nBars, oDP.NumRec)
+            Assert.Equal(oData.GetRTFieldDate(enuField.enuFieldTradeTime).Date, oDP.Date(oDP.NumRec - 1).Date)
             Assert.InRange(fLast, oDP.Low(oDP.NumRec - 1), oDP.High(oDP.NumRec - 1))
             oServer.Terminate()
         End Using

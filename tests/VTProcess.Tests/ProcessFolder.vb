@@ -25,6 +25,7 @@ Friend Module ProcessFolder
         modAppUtils.AppPath = msDir
         Dim oBusy As New CBusy
         Call New CBaseLib().InitError(msDir, "Process.log", oBusy, oBusy)
+        modUtility.InitError(msDir, "Process.log")
         goGlobals = New CGlobals
         goGlobals.Utility = New CUtility
         goGlobals.gdbSymbols = modUtility.goDBEngine().OpenDatabase(Path.Combine(msDir, "Lists", "US", "Symbols32.vtd"))

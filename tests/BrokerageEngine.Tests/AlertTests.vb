@@ -1,0 +1,59 @@
+Imports System.IO
+Imports System.Reflection
+Imports Xunit
+Imports ZenveLor
+Imports VelnoMex
+Imports VTBrokerageEngine110
+
+''' <summary>The alert manager: a price line on a chart, and a trade through it.</summary>
+Public Class AlertTests
+
+    ''' <summary>
+    ''' The profile database's alerts table, as the alert manager keeps its alerts in the open
+    ''' profile (the profile's template is not part of the brokerage engine).
+    ''' </summary>
+    Private Shared Sub NewProfileDB()
+        goGlobals.gdbProfile = New DAO.DBEngine().CreateDatabase(Path.Combine(msDir, "Stocks.vtp"), DAO.LanguageConstants.dbLangGeneral)
+        goGlobals.gdbProfile.Execute("CREATE TABLE [Alerts] ([AlertID] LONG, [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [Type] INT, " &
+            "[Periodicity] INT, [Compression] INT, [CreationDate] DATETIME, [NumBands] INT, [Date1] DATETIME, [Price1] SINGLE, [Date2] DATETIME, " &
+            "[Price2] SINGLE, [PriceAbove] BIT, [LastLimit] SINGLE, [Fired] BIT, [FiredAt] SINGLE, [DateFired] DATETIME, [Acknowledged] BIT, " &
+            "[DateAcknowledged] DATETIME, [Mode] INT, [TrendLine] BIT, [WAVPath] TEXT(255), [RTField] INT, [GTC] BIT, [AlertType] INT, [Status] INT, " &
+            "[AlwaysActive] BIT, [SigDirection] INT, [SigType] INT, [Patterns] MEMO, [Timeout] DOUBLE, [ShowChart] BIT, [LongIndicator] MEMO, " &
+            "[ShortIndicator] MEMO, [PlayTimes] DOUBLE, [Strategy] TEXT(255))")
+    End Sub
+
+    <Fact>
+    Public Sub APriceLineAlertFiresWhenATradeCrossesIt()
+        NewBrokerageDB()
+        NewProfileDB()
+        ' A market open round the clock since midnight, and its daily periods loaded.
+        Dim oMarket As New CMadeMarket(Date.Today, True)
+        oMarket.AddStock("AAPL", 100, 102, 104)
+        goIDataServer = MadeObject(Of IDataServer).Make("PCLoadedEx", True)
+        Dim oAlerts As CVTAlertManager = CType(Activator.CreateInstance(GetType(CVTAlertManager), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing,
+            New Object() {oMarket.DataManager, MadeObject(Of IAnalyzeManager).Make(), oMarket.Utility(enuMode.REAL_MODE)}, Nothing), CVTAlertManager)
+
+        ' A level line at 110 over the last two days, drawn now: above the last close of 104.
+        Dim nBand As Short
+        Dim bPriceAbove As Boolean
+        Dim nAlertID As Integer = oAlerts.AddTrendlineAlert("AAPL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1, Now,
+                                                            Date.Today.AddDays(-2).AddHours(9.5), 110, Date.Today.AddDays(-1).AddHours(9.5), 110, 0, nBand, bPriceAbove)
+        Dim oAlert As CVTAlert = oAlerts.GetAlert(nAlertID)
+        Assert.True(oAlert.PriceAbove)
+        Assert.False(oAlert.Fired)
+
+        oMarket.DataManager.Tick("AAPL", 108, Now.AddSeconds(1))
+        Assert.False(oAlert.Fired)
+
+        oMarket.DataManager.Tick("AAPL", 111.5F, Now.AddSeconds(2))
+        Assert.True(oAlert.Fired)
+        Assert.Equal(111.5F, oAlert.FiredAt)
+        ' The alert is kept as fired.
+        Dim oRS As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("Select [Fired], [FiredAt] From [Alerts] Where [AlertID] = " & nAlertID)
+        Assert.True(CBool(oRS.Fields("Fired").Value))
+        Assert.Equal(111.5F, CSng(oRS.Fields("FiredAt").Value))
+        oRS.Close()
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+End Class

@@ -1,0 +1,40 @@
+Imports Xunit
+Imports ZenveLor
+Imports VelnoMex
+Imports VTBrokerageEngine110
+
+''' <summary>The brokerage engine as the program starts it, on the brokerage database the build ships.</summary>
+Public Class EngineStartTests
+
+    <Fact>
+    Public Sub TheEngineStartsOnTheShippedDatabaseWithThePaperBrokerConnected()
+        NewBrokerageDB().Close()
+        goProcess = MadeObject(Of IOTProcessStatus).Make()
+        Dim oSignalWatch As IOTSignalWatch = MadeObject(Of IOTSignalWatch).Make("Mode", enuMode.REAL_MODE,
+            "MainWindowDetails", New Func(Of Object(), Object)(Function(a)
+                                                                   a(0) = MadeObject(Of IWindowInfo).Make("Handle", 0)
+                                                                   Return Nothing
+                                                               End Function))
+        Dim oEngine As IBrokerManager = New CBrokerManager
+        modUtilityMain.goBrokerManager = oEngine
+        modUtilityMain.goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make()
+
+        oEngine.Initialize(oSignalWatch, MadeObject(Of IOTDPMgr).Make(), MadeObject(Of IAlertNotify).Make(), MadeObject(Of IFulcrumNotify).Make(),
+                           MadeObject(Of IOrderEventsNotify).Make(), MadeObject(Of IPositionEventsNotify).Make(),
+                           MadeObject(Of IOrderNotificationEventsNotify).Make(), MadeObject(Of IBrokerEventsNotify).Make(), 0)
+
+        ' The paper brokers of each mode are there; without a brokerage licence no live broker is.
+        Assert.Equal({"Paper", "Paper-GameMode", "Simulation", "SimulationMode"},
+                     oEngine.BrokerClients.Clients.Select(Function(c) c.Broker).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray())
+        ' A new database has no broker chosen: the Paper broker is the default, connected, without accounts yet.
+        Assert.Equal("Paper", oEngine.DefaultBroker.Broker)
+        Assert.True(oEngine.DefaultBroker.Connected)
+        Assert.Equal(0, oEngine.DefaultBroker.AccountCollection.NumAccounts)
+        ' The database updates found it current.
+        Dim oDB As DAO.Database = New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+        Assert.Equal("2016 PR3D", CStr(oDB.OpenRecordset("Select [Number] From [Version]").Fields("Number").Value))
+        oDB.Close()
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+End Class

@@ -1,0 +1,57 @@
+Imports Xunit
+Imports ZenveLor
+Imports SyvaNo
+Imports DorneNix
+
+''' <summary>The paper broker: an account opened, an order placed before the open and filled from the first trade.</summary>
+Public Class PaperTradingTests
+
+    ''' <summary>The Paper broker as the brokerage engine makes it, connected to the made market.</summary>
+    Friend Shared Function ConnectedPaperBroker(ByVal oDB As DAO.Database, ByVal oMarket As CMadeMarket) As IBrokerClient
+        Dim sError As String = ""
+        Dim oClient As IBrokerClient = New CPaperClient(oMarket.DataManager, MadeObject(Of IAnalyzeManager).Make(), oMarket.Utility(enuMode.REAL_MODE), Nothing,
+                                                        New CNotificationManager, oDB, New VelnoMex.frmThreadSynch, "", enuMode.REAL_MODE, False)
+        Assert.True(oClient.Connect("", "", "", "", 0, 0, "", "", 0, 0, "", "", "", "", False, sError), sError)
+        Return oClient
+    End Function
+
+    ''' <summary>A paper account with 50,000 and no commissions, the default one.</summary>
+    Friend Shared Sub OpenAccount(ByVal oClient As IBrokerClient, ByVal sName As String)
+        Dim sError As String = ""
+        Dim oCommissions As ICommissions = New VelnoMex.CCommissions
+        Assert.True(oClient.AddAccount("", sName, 50000, oCommissions, 0.5, True, Now, sError), sError)
+    End Sub
+
+    <Fact>
+    Public Sub AMarketOrderPlacedBeforeTheOpenIsFilledByTheFirstTrade()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("IBM", 100, 101, 102)
+        Dim oClient As IBrokerClient = ConnectedPaperBroker(oDB, oMarket)
+        OpenAccount(oClient, "Practice")
+        Assert.Equal("Practice", oClient.DefaultAccount.AccountName)
+
+        Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = "IBM", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 102, .sAccountName = "Practice"}
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(oDetails, sToken, Nothing), sToken)
+        ' The market is closed: the order waits for the opening.
+        Assert.Equal(1, oClient.OpenOrderCollection.NumOrders)
+        Assert.False(oClient.OpenPositionCollection.ContainsPosition("Practice", "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+
+        oMarket.DataManager.Tick("IBM", 105, oMarket.Opening.AddMinutes(1))
+
+        Assert.Equal(0, oClient.OpenOrderCollection.NumOrders)
+        Dim oOrder As IOrder = oClient.HistOrderCollection.Orders(0)
+        Assert.Equal(IOrder.enuOrderEvent.enuOrderExecuted, oOrder.OrderEvent)
+        Assert.Equal(105.0, oOrder.ExecutionPrice)
+        Dim oPosition As IPositionManager = oClient.OpenPositionCollection.Position("Practice", "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+        Assert.NotNull(oPosition)
+        Assert.Equal(100.0F, oPosition.Positions(0).AggregateQuantity)
+        Assert.Equal(105.0, oPosition.Positions(0).EntryPrice)
+        Assert.Equal(50000.0 - 100 * 105.0, oClient.AccountCollection.Account("Practice").CurrentCash, 6)
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+End Class
