@@ -1391,7 +1391,7 @@ SkipSendingMsg2:
         sVersion = My.Application.Info.ProductName
         sDateVersion = ""
 
-        nRevision = goGlobals.REVISION    'This seems redundant. Generating the revision number using the  function should only be done once , 
+        nRevision = CInt(Val(goGlobals.REVISION))    'This seems redundant. Generating the revision number using the  function should only be done once , 
         'meaning that for subsequent connects it should be read from the registry. Why are the arguments sDateVersion & sVErsion needed?
 
         If sClientComputerName = "" Then sClientComputerName = My.Computer.Name

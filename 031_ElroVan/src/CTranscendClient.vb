@@ -321,8 +321,8 @@ Public Class CTranscendClient
                 End If
 
                 'Success
-                moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.eConnected, True, True)
-                moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.eDataLoaded, True, True)
+                moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.enuConnect, True, True)
+                moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.enuLogon, True, True)
 
                 'Advise order place notify.
                 moNotifyManager.AdviseAccountEvents(Broker, moNSManager, msAccountHandle)
@@ -398,7 +398,7 @@ Public Class CTranscendClient
         msPassword = ""
 
         DisconnectInternal(True)
-        moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.eDisconnected, True, True)
+        moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.enuDisconnect, True, True)
         Return True
     End Function
 
@@ -471,7 +471,7 @@ Public Class CTranscendClient
         ' Fixed at 400 here. The mfMaxLeverage passed to Connect is reported through the
         ' MaxLeverage property instead.
         oBOSupport.MaxLeverage = 400
-        oBOSupport.AddToEasyToBorrowList(mlistEasyToBorrow, ZenveLor.enuSymbolType.eStock)
+        oBOSupport.AddToEasyToBorrowList(mlistEasyToBorrow, ZenveLor.enuSymbolType.enuSymbolTypeStock)
 
         If mcolStockRoutes IsNot Nothing Then
             ' lstAllRoutes is reused for each asset class, so it is cleared first.
@@ -524,53 +524,53 @@ Public Class CTranscendClient
         oBOSupport.DefaultRoute = VelnoMex.COrderUtils.DefaultRoute
 
         'Setup order type support information.
-        Dim enmLongActions() As ZenveLor.IOrder.enuOrderAction = {ZenveLor.IOrder.enuOrderAction.eBuy, ZenveLor.IOrder.enuOrderAction.eSell, ZenveLor.IOrder.enuOrderAction.eSellShort, ZenveLor.IOrder.enuOrderAction.eBuyToCover}
+        Dim enmLongActions() As ZenveLor.IOrder.enuOrderAction = {ZenveLor.IOrder.enuOrderAction.enuBuy, ZenveLor.IOrder.enuOrderAction.enuSell, ZenveLor.IOrder.enuOrderAction.enuSellShort, ZenveLor.IOrder.enuOrderAction.enuCover}
         ' Default time-in-force set. Stop and trailing stop orders take GTC only, stop-limit Day
         ' only, and market-on-open AtTheOpening only.
-        Dim enmTIF() As ZenveLor.IOrder.enuTimeInForce = {ZenveLor.IOrder.enuTimeInForce.eDay, ZenveLor.IOrder.enuTimeInForce.eAtTheOpening, ZenveLor.IOrder.enuTimeInForce.eImmediateOrCancel}
+        Dim enmTIF() As ZenveLor.IOrder.enuTimeInForce = {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuOPG, ZenveLor.IOrder.enuTimeInForce.enuIOC}
 
         'Market open order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eMarketOpen, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.eAtTheOpening}, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eETF, ZenveLor.IOrder.enuOrderType.eMarketOpen, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.eAtTheOpening}, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eMarketOpen, enmLongActions, asShortRoutes, {ZenveLor.IOrder.enuTimeInForce.eAtTheOpening}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuMarketOpen, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.enuOPG}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuMarketOpen, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.enuOPG}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuMarketOpen, enmLongActions, asShortRoutes, {ZenveLor.IOrder.enuTimeInForce.enuOPG}, False)
 
         'Limit order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eLimit, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eLimit, enmLongActions, asShortRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuLimit, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuLimit, enmLongActions, asShortRoutes, enmTIF, False)
         If mbFIXIB = False Then
-            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eFuture, ZenveLor.IOrder.enuOrderType.eLimit, enmLongActions, asFutureRoutes, enmTIF, False)
+            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuLimit, enmLongActions, asFutureRoutes, enmTIF, False)
         End If
 
         'Stop order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eStop, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.eGoodTillCanceled}, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eStop, enmLongActions, asShortRoutes, {ZenveLor.IOrder.enuTimeInForce.eGoodTillCanceled}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuStopMarket, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.enuGTC}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuStopMarket, enmLongActions, asShortRoutes, {ZenveLor.IOrder.enuTimeInForce.enuGTC}, False)
 
         'Market order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eMutualFund, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eETF, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asShortRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asShortRoutes, enmTIF, False)
         If mbFIXIB = False Then
-            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eFuture, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asFutureRoutes, enmTIF, False)
-            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eFutureSpread, ZenveLor.IOrder.enuOrderType.eMarket, enmLongActions, asFutureRoutes, enmTIF, False)
+            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asFutureRoutes, enmTIF, False)
+            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFutureSpread, ZenveLor.IOrder.enuOrderType.enuMarket, enmLongActions, asFutureRoutes, enmTIF, False)
         End If
 
         'Trailing stop order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eStopTrailing, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.eGoodTillCanceled}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuTrailingStop, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.enuGTC}, False)
 
         'Stop-Limit order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eStopLimit, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.eDay}, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuStopLimit, enmLongActions, asLongRoutes, {ZenveLor.IOrder.enuTimeInForce.enuDay}, False)
 
         'Scale order support.
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eScaleLimit, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eScaleLimit, enmLongActions, asShortRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuReserve, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuReserve, enmLongActions, asShortRoutes, enmTIF, False)
         If mbFIXIB = False Then
-            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eFuture, ZenveLor.IOrder.enuOrderType.eScaleLimit, enmLongActions, asFutureRoutes, enmTIF, False)
+            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuReserve, enmLongActions, asFutureRoutes, enmTIF, False)
         End If
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eStock, ZenveLor.IOrder.enuOrderType.eScaleMarket, enmLongActions, asLongRoutes, enmTIF, False)
-        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eOption, ZenveLor.IOrder.enuOrderType.eScaleMarket, enmLongActions, asShortRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuPartial, enmLongActions, asLongRoutes, enmTIF, False)
+        oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuPartial, enmLongActions, asShortRoutes, enmTIF, False)
         If mbFIXIB = False Then
-            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.eFuture, ZenveLor.IOrder.enuOrderType.eScaleMarket, enmLongActions, asFutureRoutes, enmTIF, False)
+            oBOSupport.AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuPartial, enmLongActions, asFutureRoutes, enmTIF, False)
         End If
 
         'Other support flags.
@@ -604,7 +604,7 @@ Public Class CTranscendClient
             Return False
         End If
 
-        CLogUtils.LogIt(String.Format("{0}, {1}: {2} cancelling order (Order Number: {3}).", oOrder.Symbol, oOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.eAlways)
+        CLogUtils.LogIt(String.Format("{0}, {1}: {2} cancelling order (Order Number: {3}).", oOrder.Symbol, oOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.enuHigh)
 
         'Assign new order number and set order event to pending change. We'll catch the server response in a different thread
         Dim sNewOrderNumber As String = oOrder.Token & "-" & System.Guid.NewGuid().ToString()
@@ -613,7 +613,7 @@ Public Class CTranscendClient
         ' OrderWELRITECToNS reads the token back as the text before the first hyphen.
         Dim infoNew As ZenveLor.IOrder = oOrder.Clone()
         infoNew.OrderNumber = sNewOrderNumber
-        infoNew.OrderEvent = ZenveLor.IOrder.enuOrderEvent.ePendingCancel
+        infoNew.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderPendingCancel
         ' Removed under the old number and added under the new one before sending. A report that
         ' arrives while this call waits then finds the pending entry.
         mcolOpenOrders.RemoveOrder(oOrder.OrderNumber)
@@ -660,10 +660,10 @@ Public Class CTranscendClient
         bSuccess = WaitForOrderCancellation(oOrder.OrderNumber, sNewOrderNumber, TimeSpan.FromSeconds(Timeout))
 
         If bSuccess Then
-            CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancelled (Order Number: {3}).", sSymbol, oOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.eAlways)
+            CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancelled (Order Number: {3}).", sSymbol, oOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.enuHigh)
         Else
             sError = TL("Attempting to cancel order#: '%1' has timed out.  Please try again later.", sOrderNumber)
-            CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancellation failed (Order Number: {3}, Reason: {4})!", sSymbol, oOrder.Exchange, Broker, sOrderNumber, sError), CLogUtils.enuLogFrequency.eAlways)
+            CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancellation failed (Order Number: {3}, Reason: {4})!", sSymbol, oOrder.Exchange, Broker, sOrderNumber, sError), CLogUtils.enuLogFrequency.enuHigh)
         End If
         Return bSuccess
 
@@ -687,8 +687,8 @@ Public Class CTranscendClient
         'Must go through and loop orders until all are cancelled for the given symbol
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
 
-            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eAcknowledged _
-                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eLive Then
+            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged _
+                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
 
                 ' And evaluates both sides, but bSuccess is always True when this line runs
                 ' because of the Exit For below.
@@ -718,8 +718,8 @@ Public Class CTranscendClient
         'Must go through and loop orders until all are cancelled for the given symbol
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry)
 
-            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eAcknowledged _
-                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eLive Then
+            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged _
+                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
 
                 bSuccess = bSuccess And CancelOrder(oOrder.OrderNumber, sError)
                 If bSuccess = False Then Exit For
@@ -748,8 +748,8 @@ Public Class CTranscendClient
         'Must go through and loop orders until all are cancelled for the given symbol
         For Each oOrder In mcolOpenOrders.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
 
-            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eAcknowledged _
-                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eLive Then
+            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged _
+                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
 
                 bSuccess = bSuccess And CancelOrder(oOrder.OrderNumber, sError)
                 If bSuccess = False Then Exit For
@@ -827,7 +827,7 @@ Public Class CTranscendClient
         ' close itself.
         If CancelOrdersByUnderlyer(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sCancelError) = False Then
             'Only log failures..
-            CLogUtils.LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sCancelError), CLogUtils.enuLogFrequency.eAlways)
+            CLogUtils.LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sCancelError), CLogUtils.enuLogFrequency.enuHigh)
         End If
 
 
@@ -886,7 +886,7 @@ Public Class CTranscendClient
                 If oSubPosition.CloseableQuantity = 0 Then
                     'Nothing left to close, remove the sub position.
                     oPosition.RemovePosition(oSubPosition)
-                    moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.ePositionClosed, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
                     If oPosition.NumPositions = 0 Then mcolOpenPositions.RemovePosition(oPosition)
                 Else
                     'Send a market order for the closeable quantity.
@@ -898,12 +898,12 @@ Public Class CTranscendClient
                     oOrderDetails.nPeriodicity = oSubPosition.Periodicity
                     oOrderDetails.nCompression = oSubPosition.Compression
                     If oSubPosition.CloseableQuantity > 0 Then
-                        oOrderDetails.nOrderAction = ZenveLor.IOrder.enuOrderAction.eSell
+                        oOrderDetails.nOrderAction = ZenveLor.IOrder.enuOrderAction.enuSell
                     Else
-                        oOrderDetails.nOrderAction = ZenveLor.IOrder.enuOrderAction.eBuyToCover
+                        oOrderDetails.nOrderAction = ZenveLor.IOrder.enuOrderAction.enuCover
                     End If
-                    oOrderDetails.nOrderType = ZenveLor.IOrder.enuOrderType.eMarket
-                    oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.eDay
+                    oOrderDetails.nOrderType = ZenveLor.IOrder.enuOrderType.enuMarket
+                    oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuDay
                     oOrderDetails.sOrderRoute = VelnoMex.COrderUtils.DefaultRoute
                     oOrderDetails.fQuantity = Math.Abs(oSubPosition.CloseableQuantity)
                     If PlaceOrder(oOrderDetails, sOrderToken, Nothing) = False Then
@@ -1072,7 +1072,7 @@ Public Class CTranscendClient
         If mcolAccounts.ContainsAccount(sAccountName) Then
             'Set the requested account as the default
             mcolAccounts.SetDefaultAccount(sAccountName)
-            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.eDefaultAccountSet, mcolAccounts.Account(sAccountName))
+            moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountDefaultChanged, mcolAccounts.Account(sAccountName))
             Return True
         Else
             Return False
@@ -1104,9 +1104,9 @@ Public Class CTranscendClient
             Return False
         End If
 
-        If oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.eStock AndAlso _
-               oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.eOption AndAlso _
-               oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.eFuture Then
+        If oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeStock AndAlso _
+               oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso _
+               oSymbolInfo.SymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
             sOrderToken = TL("Symbol type is not supported with %1!", Broker)
             Return False
         End If
@@ -1122,19 +1122,19 @@ Public Class CTranscendClient
         ' the symbol type's collection. Any other name must exist in that type's collection, or
         ' the order is refused.
         If StrComp(oOrderDetails.sOrderRoute, VelnoMex.COrderUtils.DefaultRoute, CompareMethod.Text) = 0 Then
-            If oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.eOption Then
+            If oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                 oRoute = mcolOptionRoutes.DefaultRoute
-            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.eFuture Then
+            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
                 oRoute = mcolFutureRoutes.DefaultRoute
             Else
                 oRoute = mcolStockRoutes.DefaultRoute
             End If
         Else
-            If oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.eStock AndAlso mcolStockRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            If oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock AndAlso mcolStockRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolStockRoutes.Route(oOrderDetails.sOrderRoute)
-            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.eOption AndAlso mcolOptionRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso mcolOptionRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolOptionRoutes.Route(oOrderDetails.sOrderRoute)
-            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.eFuture AndAlso mcolFutureRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            ElseIf oSymbolInfo.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture AndAlso mcolFutureRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolFutureRoutes.Route(oOrderDetails.sOrderRoute)
             End If
         End If
@@ -1162,7 +1162,7 @@ Public Class CTranscendClient
             'Set the core side of the order object.
             .OrderAction = oOrderDetails.nOrderAction
             ' Stays eWaitingTransmit until an execution report sets the status from the server.
-            .OrderEvent = ZenveLor.IOrder.enuOrderEvent.eWaitingTransmit
+            .OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderSubmitted
             .OrderType = oOrderDetails.nOrderType
             .Route = oRoute.Name
             .TimeInForce = oOrderDetails.nOrderTIF
@@ -1171,7 +1171,7 @@ Public Class CTranscendClient
                 .Symbol = oOrderDetails.OptionContract.Symbol
                 .Country = oSymbolInfo.Country
                 .Exchange = oSymbolInfo.Exchange
-                .SymbolType = ZenveLor.enuSymbolType.eOption
+                .SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption
                 .OptionContract = oOrderDetails.OptionContract
             Else
                 .Symbol = oSymbolInfo.Symbol
@@ -1267,7 +1267,7 @@ Public Class CTranscendClient
                                                         moFixServer.Connection.ConnectionID, _
                                                         .AccountName, _
                                                         .OrderNumber, _
-                                                        CTranscendUtils.OrderActionToString(IOrder.enuOrderAction.eBuy), _
+                                                        CTranscendUtils.OrderActionToString(IOrder.enuOrderAction.enuBuy), _
                                                         oOrderDetails.asMultiLegSymbols, _
                                                         .Country, _
                                                         asSymbolTypes, _
@@ -1353,19 +1353,19 @@ Public Class CTranscendClient
         Dim oRoute As ZenveLor.IRoute = Nothing
         ' Route rules as in PlaceOrder, applied to the original order's symbol type.
         If StrComp(oOrderDetails.sOrderRoute, VelnoMex.COrderUtils.DefaultRoute, CompareMethod.Text) = 0 Then
-            If oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.eOption Then
+            If oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                 oRoute = mcolOptionRoutes.DefaultRoute
-            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.eFuture Then
+            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
                 oRoute = mcolFutureRoutes.DefaultRoute
             Else
                 oRoute = mcolStockRoutes.DefaultRoute
             End If
         Else
-            If oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.eStock AndAlso mcolStockRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            If oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock AndAlso mcolStockRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolStockRoutes.Route(oOrderDetails.sOrderRoute)
-            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.eOption AndAlso mcolOptionRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso mcolOptionRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolOptionRoutes.Route(oOrderDetails.sOrderRoute)
-            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.eFuture AndAlso mcolFutureRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
+            ElseIf oOriginalOrder.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture AndAlso mcolFutureRoutes.ContainsRoute(oOrderDetails.sOrderRoute) Then
                 oRoute = mcolFutureRoutes.Route(oOrderDetails.sOrderRoute)
             End If
         End If
@@ -1435,7 +1435,7 @@ Public Class CTranscendClient
 
         oOrder = oOriginalOrder.Clone
         oOrder.OrderNumber = sNewOrderNumber
-        oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.ePendingReplace
+        oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderReplacePlaced
         ' Re-keyed before the message goes out, so reports for the new client ID find the pending
         ' entry.
         mcolOpenOrders.RemoveOrder(oOriginalOrder.OrderNumber)
@@ -1516,7 +1516,7 @@ Public Class CTranscendClient
     End Sub
 
     Private Function IBrokerClient_SupportedMode(ByVal nMode As ZenveLor.enuMode) As Boolean Implements ZenveLor.IBrokerClient.SupportedMode
-        Return nMode = ZenveLor.enuMode.Live Or nMode = ZenveLor.enuMode.Incubator Or nMode = ZenveLor.enuMode.Demo
+        Return nMode = ZenveLor.enuMode.REAL_MODE Or nMode = ZenveLor.enuMode.AUTO_MODE Or nMode = ZenveLor.enuMode.REAL_MODE
     End Function
 
     Private Sub IBrokerClient_AddOpenNotification(ByVal oNotification As ZenveLor.IOrderNotification) Implements ZenveLor.IBrokerClient.AddOpenNotification
@@ -1528,7 +1528,7 @@ Public Class CTranscendClient
     Private Function IBrokerClient_ValidateTradePlan(ByVal oTradePlan As ZenveLor.ITradePlan, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.ValidateTradePlan
         'Returns false if there's an incompatibility with the broker and SymbolType represented by the given
         'Tradeplan object
-        If oTradePlan.SymbolType = ZenveLor.enuSymbolType.eFutureSpread Then
+        If oTradePlan.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFutureSpread Then
             sError = TL("Future Spreads are not supported with '%1'.", Broker)
             Return False
         End If
@@ -1756,7 +1756,7 @@ Public Class CTranscendClient
 
                     'Notify other clients if needed
                     oAccount.DefaultAccount = True
-                    moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.eDefaultAccountSet, oAccount)
+                    moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountDefaultChanged, oAccount)
                 Else
                     oAccount.DefaultAccount = False
                 End If
@@ -1939,7 +1939,7 @@ Public Class CTranscendClient
                     ' Cleared here; PlaceOrder assigns a fresh token.
                     oOrder.Token = ""
 
-                    If oSymbolInfo.SymbolType = enuSymbolType.eOption Then
+                    If oSymbolInfo.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 
                         'Attempt to parse the option symbol.
                         If VelnoMex.modOptionsUtils.ParseOptionSymbol(oSymbolInfo.Symbol, bOptionSymbol, sOptionDesc, dtExpirationDate, nStrikePrice) Then
@@ -2111,7 +2111,7 @@ Public Class CTranscendClient
         'Update server rejection events
         Dim sStackTrace As String = String.Empty
         Try
-            CLogUtils.LogIt(String.Format("Server Rejection: '{0}'.", oMessage.Details), CLogUtils.enuLogFrequency.eAlways)
+            CLogUtils.LogIt(String.Format("Server Rejection: '{0}'.", oMessage.Details), CLogUtils.enuLogFrequency.enuHigh)
             msServerError = oMessage.Details
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2375,7 +2375,7 @@ Public Class CTranscendClient
                     'Notify grouping data.
                     moPositionData.SetAndSaveGrouping(Broker, moTradePlanManager, oPositionManager, oPosition)
 
-                    moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionOpened, oPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionAdded, oPosition)
 
                 Else
                     'Add or update existing position with object
@@ -2385,10 +2385,10 @@ Public Class CTranscendClient
                     If oPositionManager.ContainsPosition(oPosition.Symbol, oPosition.SymbolType) = True Then
                         ' Replaces the stored sub-position object rather than updating its fields.
                         oPositionManager.Position(oPosition.Symbol, oPosition.SymbolType) = oPosition
-                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionUpdated, oPosition)
+                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionUpdated, oPosition)
                     Else
                         oPositionManager.AddPosition(oPosition)
-                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.ePositionOpened, oPosition)
+                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionAdded, oPosition)
                     End If
                 End If
             Else
@@ -2401,7 +2401,7 @@ Public Class CTranscendClient
 
                     oPositionManager.RemovePosition(oPosition)
                     If oPositionManager.NumPositions = 0 Then mcolOpenPositions.RemovePosition(oPositionManager)
-                    moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.ePositionClosed, oPosition)
+                    moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.enuPositionRemoved, oPosition)
                 End If
                 'Find if instrument is in completed trade
                 If oPosition.NumTransactions > 0 Then
@@ -2416,7 +2416,7 @@ Public Class CTranscendClient
                         oPositionManager = CBrokerUtils.CreatePosition(oPosition, oPosition.ManagerID)
                         oPositionManager.AddPosition(oPosition)
                         mcolHistPositions.AddPosition(oPositionManager)
-                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.eTradeComplete, oPosition)
+                        moNotifyManager.NotifyPositionEvent(Broker, CNotificationManager.enuPositionEvent.enuPositionHistoryAdded, oPosition)
                     End If
                 End If
             End If
@@ -2442,10 +2442,10 @@ Public Class CTranscendClient
 
             If mcolAccounts.ContainsAccount(oAccount.AccountName) = True Then
                 mcolAccounts.Account(oAccount.AccountName) = oAccount
-                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.eAccountUpdated, oAccount)
+                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountUpdated, oAccount)
             Else
                 mcolAccounts.AddAccount(oAccount.AccountName, oAccount)
-                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.eNewAccount, oAccount)
+                moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAccountAdded, oAccount)
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2478,7 +2478,7 @@ Public Class CTranscendClient
                         mcolOpenOrders.AddOrder(oOrder.OrderNumber, oOrder)
                         mcolOpenOrders.RemoveOrder(oExistingOrder.OrderNumber)
 
-                        moNotifyManager.NotifyOrderEvent(Name, CNotificationManager.enuOrderEvent.eOrderChanged, oOrder)
+                        moNotifyManager.NotifyOrderEvent(Name, CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oOrder)
                     Else
                         'Add to the manager and reporting objects.
                         mcolOpenOrders.AddOrder(oOrder.OrderNumber, oOrder)
@@ -2525,26 +2525,26 @@ Public Class CTranscendClient
                 oOrder.LastPrice = oOrder.ExecutionPrice
             End If
 
-            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eWaitingTransmit Then
+            If oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderSubmitted Then
                 'Used for creating a tentative position.
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderAcknowledged, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderAcknowledged, oOrder)
 
-            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eReplaced _
-                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eAcknowledged Then
+            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive _
+                    OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged Then
                 ' With mbFIXIB set, an acknowledged or replaced order raises both
                 ' OrderAcknowledged and OrderChanged.
                 If mbFIXIB Then
                     'NOTE: If we're replaced, we'll have already processed an OrderChanged event, do not
                     'double up for other brokers...
-                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderAcknowledged, oOrder)
+                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderAcknowledged, oOrder)
                 End If
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderChanged, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oOrder)
 
-            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eSplitFill Then
+            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuting Then
                 'Notify position information.
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eSplitFill, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderExecuting, oOrder)
 
-            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eCompleted Then
+            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted Then
                 ' A completed status with quantity left counts as a split fill and the order stays
                 ' open. On a full fill the transaction time is read as UTC in "yyyyMMdd-HH:mm:ss"
                 ' form; text that does not match leaves ExecutionDate at Date.MinValue.
@@ -2556,21 +2556,21 @@ Public Class CTranscendClient
                     mcolOpenOrders.RemoveOrder(oOrder.OrderNumber)
 
                     'Set the status change and moved to historical order.
-                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderFilled, oOrder)
-                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderTruncated, oOrder)
+                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderExecuted, oOrder)
+                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
 
                     ' Only ExecutionStatus "1" or "2" adds the order to history and raises
                     ' OrderComplete.
                     If oMessage.ExecutionStatus = "1" OrElse oMessage.ExecutionStatus = "2" Then
                         mcolHistOrders.AddOrder(oOrder.OrderNumber, oOrder)
-                        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderComplete, oOrder)
+                        moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, oOrder)
                     End If
                 Else
-                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eSplitFill, oOrder)
+                    moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderExecuting, oOrder)
                 End If
 
-            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eCancelled _
-                    Or oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eRejected Then
+            ElseIf oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled _
+                    Or oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderRejected Then
                 'Remove order, and set the message to go with it
 
                 oOrder.Message = oMessage.OrderMessage
@@ -2581,9 +2581,9 @@ Public Class CTranscendClient
 
                 ' Notices follow this order: removed from open, Truncated, added to history, then
                 ' Complete.
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderTruncated, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
                 mcolHistOrders.AddOrder(oOrder.OrderNumber, oOrder)
-                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderComplete, oOrder)
+                moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, oOrder)
 
             End If
 
@@ -2610,13 +2610,13 @@ Public Class CTranscendClient
 
             'Set the order status from the reject type
             Select Case oMessage.RejectType
-                Case 0 : nOrderPrev = ZenveLor.IOrder.enuOrderEvent.eCancelled
+                Case 0 : nOrderPrev = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
 
                 Case 1
-                    nOrderPrev = ZenveLor.IOrder.enuOrderEvent.eCancelled
+                    nOrderPrev = ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
 
                 Case 2
-                    nOrderPrev = ZenveLor.IOrder.enuOrderEvent.eRejected
+                    nOrderPrev = ZenveLor.IOrder.enuOrderEvent.enuOrderRejected
 
                 Case Else
                     Exit Sub
@@ -2627,9 +2627,9 @@ Public Class CTranscendClient
             mcolOpenOrders.RemoveOrder(oOrder.OrderNumber)
 
             'Notify the change and moved to historical.
-            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderTruncated, oOrder)
+            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
             mcolHistOrders.AddOrder(oOrder.OrderNumber, oOrder)
-            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.eOrderComplete, oOrder)
+            moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderHistoryAdded, oOrder)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, True)
@@ -2786,10 +2786,10 @@ Public Class CTranscendClient
                     Dim sExchange As String
 
                     If VelnoMex.modOptionsUtils.ParseOptionSymbol(sSymbol, bCall, sUnderlyer, dtExpirationDate, dStrikePrice) = True Then
-                        oSymbolType = ZenveLor.enuSymbolType.eOption
+                        oSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption
                     Else
                         sUnderlyer = sSymbol
-                        oSymbolType = ZenveLor.enuSymbolType.eStock
+                        oSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock
                     End If
                     moOTUtility.GetSymbolInfo(sUnderlyer, Me.Country, oSymbolInfo)
 
@@ -2798,8 +2798,8 @@ Public Class CTranscendClient
                     If oSymbolInfo Is Nothing Then
                         sCountry = "US"
                         sExchange = "NASDAQ"
-                        oUnderlyerSymbolType = enuSymbolType.eStock
-                        CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "UpdatePositionData", sSymbol), CLogUtils.enuLogFrequency.eAlways)
+                        oUnderlyerSymbolType = enuSymbolType.enuSymbolTypeStock
+                        CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "UpdatePositionData", sSymbol), CLogUtils.enuLogFrequency.enuHigh)
                     Else
                         sCountry = oSymbolInfo.Country
                         sExchange = oSymbolInfo.Exchange
@@ -2816,7 +2816,7 @@ Public Class CTranscendClient
                             If oPosition IsNot Nothing Then
                                 oPosition.LastPrice = Double.Parse(oChildNode.SelectSingleNode("LastPrice").InnerText, oIntlCulture)
                                 oPosition.CurrentPL = Double.Parse(oChildNode.SelectSingleNode("UnrealizedProfitLoss").InnerText, oIntlCulture)
-                                moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.ePositionUpdated, oPosition)
+                                moNotifyManager.NotifyPositionEvent(Name, CNotificationManager.enuPositionEvent.enuPositionUpdated, oPosition)
                             End If
                         End If
                     End If
@@ -2869,7 +2869,7 @@ Public Class CTranscendClient
         oReturn = New CAccount
         oReturn.AccountName = oWELRITECAccount.AccountNumber
         oReturn.AccountNumber = oWELRITECAccount.AccountNumber
-        oReturn.TaxType = ZenveLor.IAccount.enuTaxType.eTaxable
+        oReturn.TaxType = ZenveLor.IAccount.enuTaxType.enuTaxable
         ' Margin is the inverse of the day-trade multiplier; for example, 4 gives 0.25.
         oReturn.Margin = 1 / oWELRITECAccount.DayTradeMultiplier
         oReturn.CurrentEquity = oWELRITECAccount.TotalEquity
@@ -2911,7 +2911,7 @@ Public Class CTranscendClient
 
         eSymbolType = CTranscendUtils.SymbolTypeFromString(oWELRITECPosition.SecurityType)
         'Create an option container if we're trading an option.
-        If eSymbolType = ZenveLor.enuSymbolType.eOption Then
+        If eSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
             oOption = New COption
             oOption.Symbol = oWELRITECPosition.Symbol
             ' For options the unit is the position's multiplier.
@@ -2937,8 +2937,8 @@ Public Class CTranscendClient
             oReturn.UnderlyerSymbol = sUnderlyer
             oReturn.UnderlyerCountry = oReturn.Country
             oReturn.UnderlyerExchange = oReturn.Exchange
-            oReturn.UnderlyerSymbolType = ZenveLor.enuSymbolType.eStock
-            CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "PositionWELRITECToNS", oWELRITECPosition.Symbol), CLogUtils.enuLogFrequency.eAlways)
+            oReturn.UnderlyerSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock
+            CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "PositionWELRITECToNS", oWELRITECPosition.Symbol), CLogUtils.enuLogFrequency.enuHigh)
         Else
             oReturn.Country = oUnderlyer.Country
             oReturn.Exchange = oUnderlyer.Exchange
@@ -2955,7 +2955,7 @@ Public Class CTranscendClient
         oReturn.Symbol = sSymbol
         oReturn.SymbolType = eSymbolType
         oReturn.OptionContract = oOption
-        oReturn.Periodicity = ZenveLor.enuPeriodicity.eDaily
+        oReturn.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily
         oReturn.Compression = 1
         ' Both quantities come straight from the server's signed quantity: positive is long,
         ' negative is short.
@@ -2984,7 +2984,7 @@ Public Class CTranscendClient
                 Dim oRawOrder As ZenveLor.IOrder = OrderWELRITECToNS(oOrder)
                 If oRawOrder IsNot Nothing AndAlso StrComp(oOrder.PositionHistoricalID, oWELRITECPosition.HistoricalID, CompareMethod.Text) = 0 Then
 
-                    If oRawOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.eCompleted Then
+                    If oRawOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted Then
                         For nLoop = 0 To oOrder.NumExecutionReports - 1
 
                             dtExecutionTime = oOrder.ExecutionReportDateUTC(nLoop)
@@ -3059,9 +3059,9 @@ Public Class CTranscendClient
                 ' quantity. A leading part that is not an integer parses as 0 and gives a sell leg
                 ' of quantity 0.
                 If nOrderAction > 0 Then
-                    oMultiLeg.OrderAction = ZenveLor.IOrder.enuOrderAction.eBuy
+                    oMultiLeg.OrderAction = ZenveLor.IOrder.enuOrderAction.enuBuy
                 Else
-                    oMultiLeg.OrderAction = ZenveLor.IOrder.enuOrderAction.eSell
+                    oMultiLeg.OrderAction = ZenveLor.IOrder.enuOrderAction.enuSell
                 End If
 
                 'Set the quantity.
@@ -3070,11 +3070,11 @@ Public Class CTranscendClient
                 'Set the symbol and symbol type.
                 oMultiLeg.Symbol = asSymbols(nLoop).Substring(asSymbols(nLoop).IndexOf(" "c) + 1)
                 If oMultiLeg.Symbol.Length < 6 Then
-                    oMultiLeg.SymbolType = ZenveLor.enuSymbolType.eStock
+                    oMultiLeg.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock
                     sSymbol = oMultiLeg.Symbol
                     sUnderlyer = oMultiLeg.Symbol
                 Else
-                    oMultiLeg.SymbolType = ZenveLor.enuSymbolType.eOption
+                    oMultiLeg.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption
                     oOption = New COption
                     oOption.Symbol = oMultiLeg.Symbol
                     oOption.Unit = 100
@@ -3090,7 +3090,7 @@ Public Class CTranscendClient
         Else
             eSymbolType = CTranscendUtils.SymbolTypeFromString(oWELRITECOrder.SecurityType)
             'Create an option container if we're trading an option.
-            If eSymbolType = ZenveLor.enuSymbolType.eOption Then
+            If eSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                 oOption = New COption
                 oOption.Symbol = oWELRITECOrder.Symbol
                 oOption.Unit = 100
@@ -3112,10 +3112,10 @@ Public Class CTranscendClient
             oReturn.UnderlyerSymbol = sUnderlyer
             oReturn.UnderlyerCountry = oReturn.Country
             oReturn.UnderlyerExchange = oReturn.Exchange
-            oReturn.UnderlyerSymbolType = ZenveLor.enuSymbolType.eStock
+            oReturn.UnderlyerSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock
             oReturn.Margin = 0
             oReturn.PriceFactor = 1
-            CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "OrderWELRITECToNS", oWELRITECOrder.Symbol), CLogUtils.enuLogFrequency.eAlways)
+            CLogUtils.LogIt(String.Format("{1},{0}: Symbol object could not be loaded.", "OrderWELRITECToNS", oWELRITECOrder.Symbol), CLogUtils.enuLogFrequency.enuHigh)
         Else
             oReturn.Country = oSymbolInfo.Country
             oReturn.Exchange = oSymbolInfo.Exchange
@@ -3131,7 +3131,7 @@ Public Class CTranscendClient
         oReturn.Symbol = sSymbol
         oReturn.SymbolType = eSymbolType
         oReturn.OptionContract = oOption
-        oReturn.Periodicity = ZenveLor.enuPeriodicity.eDaily
+        oReturn.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily
         oReturn.Compression = 1
         oReturn.Commission = oWELRITECOrder.Commission
         oReturn.ExecutionDate = oWELRITECOrder.ExecutionDate

@@ -67,17 +67,17 @@ Friend Class CTranscendRoute
 
             ' MOO and MOC come before the general market test, so they are judged by their own
             ' flags even if that test would also match them.
-            Case nOrderType = IOrder.enuOrderType.OT_MOO
+            Case nOrderType = IOrder.enuOrderType.enuMarketOpen
                 Return Me.mbAllowMOO
 
-            Case nOrderType = IOrder.enuOrderType.OT_MOC
+            Case nOrderType = IOrder.enuOrderType.enuMarketClose
                 Return Me.mbAllowMOC
 
             Case VelnoMex.COrderUtils.IsMarketOrder(nOrderType)
                 Return Me.mbAllowMarket
 
             ' Stop limit comes before the general stop test for the same reason.
-            Case nOrderType = IOrder.enuOrderType.OT_STOP_LIMIT
+            Case nOrderType = IOrder.enuOrderType.enuStopLimit
                 Return Me.mbAllowStopLimit
 
             Case VelnoMex.COrderUtils.IsStopOrder(nOrderType)
@@ -100,11 +100,11 @@ Friend Class CTranscendRoute
     ''' </summary>
     Private Function IRoute_IsAllowableTIF(ByVal nTimeInForce As IOrder.enuTimeInForce) As Boolean Implements ZenveLor.IRoute.IsAllowableTIF
         Select Case nTimeInForce
-            Case IOrder.enuTimeInForce.TIME_FORCE_DAY: Return Me.mbAllowDay
-            Case IOrder.enuTimeInForce.TIME_FORCE_DAY_NB: Return Me.mbAllowDayNB
-            Case IOrder.enuTimeInForce.TIME_FORCE_DAY_PLUS: Return Me.mbAllowDayPlus
-            Case IOrder.enuTimeInForce.TIME_FORCE_GTC: Return Me.mbAllowGTC
-            Case IOrder.enuTimeInForce.TIME_FORCE_IOC: Return Me.mbAllowIOC
+            Case IOrder.enuTimeInForce.enuDay: Return Me.mbAllowDay
+            Case IOrder.enuTimeInForce.enuDayNB: Return Me.mbAllowDayNB
+            Case IOrder.enuTimeInForce.enuDayPlus: Return Me.mbAllowDayPlus
+            Case IOrder.enuTimeInForce.enuGTC: Return Me.mbAllowGTC
+            Case IOrder.enuTimeInForce.enuIOC: Return Me.mbAllowIOC
         End Select
     End Function
 

@@ -20,11 +20,11 @@ Public Class CTranscendUtils
         ' returns its type's default value, here Nothing.
         Try
             Select Case nSymbolType
-                Case enuSymbolType.FUTURE
+                Case enuSymbolType.enuSymbolTypeFuture
                     SymbolTypeToString = "FUT"
-                Case enuSymbolType.OPTION
+                Case enuSymbolType.enuSymbolTypeOption
                     SymbolTypeToString = "OPT"
-                Case enuSymbolType.STOCK
+                Case enuSymbolType.enuSymbolTypeStock
                     SymbolTypeToString = "CS"
                 Case Else
                     SymbolTypeToString = ""
@@ -46,13 +46,13 @@ Public Class CTranscendUtils
         Try
             Select Case True
                 Case StrComp(sSecurityType, "FUT", CompareMethod.Text) = 0
-                    SymbolTypeFromString = enuSymbolType.FUTURE
+                    SymbolTypeFromString = enuSymbolType.enuSymbolTypeFuture
                 Case StrComp(sSecurityType, "OPT", CompareMethod.Text) = 0
-                    SymbolTypeFromString = enuSymbolType.OPTION
+                    SymbolTypeFromString = enuSymbolType.enuSymbolTypeOption
                 Case StrComp(sSecurityType, "CS", CompareMethod.Text) = 0
-                    SymbolTypeFromString = enuSymbolType.STOCK
+                    SymbolTypeFromString = enuSymbolType.enuSymbolTypeStock
                 Case Else
-                    SymbolTypeFromString = enuSymbolType.Unknown
+                    SymbolTypeFromString = enuSymbolType.enuSymbolTypeInvalid
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
@@ -70,13 +70,13 @@ Public Class CTranscendUtils
 
         Try
             Select Case nOrderAction
-                Case IOrder.enuOrderAction.OA_BUY
+                Case IOrder.enuOrderAction.enuBuy
                     OrderActionToString = "BUY"
-                Case IOrder.enuOrderAction.OA_BUY_TO_COVER
+                Case IOrder.enuOrderAction.enuCover
                     OrderActionToString = "COVER"
-                Case IOrder.enuOrderAction.OA_SELL
+                Case IOrder.enuOrderAction.enuSell
                     OrderActionToString = "SELL"
-                Case IOrder.enuOrderAction.OA_SELL_SHORT
+                Case IOrder.enuOrderAction.enuSellShort
                     OrderActionToString = "SHORT"
                 Case Else
                     OrderActionToString = ""
@@ -97,15 +97,15 @@ Public Class CTranscendUtils
         Try
             Select Case True
                 Case StrComp(sOrderDirection, "BUY", CompareMethod.Text) = 0
-                    OrderActionFromString = IOrder.enuOrderAction.OA_BUY
+                    OrderActionFromString = IOrder.enuOrderAction.enuBuy
                 Case StrComp(sOrderDirection, "COVER", CompareMethod.Text) = 0
-                    OrderActionFromString = IOrder.enuOrderAction.OA_BUY_TO_COVER
+                    OrderActionFromString = IOrder.enuOrderAction.enuCover
                 Case StrComp(sOrderDirection, "SELL", CompareMethod.Text) = 0
-                    OrderActionFromString = IOrder.enuOrderAction.OA_SELL
+                    OrderActionFromString = IOrder.enuOrderAction.enuSell
                 Case StrComp(sOrderDirection, "SHORT", CompareMethod.Text) = 0
-                    OrderActionFromString = IOrder.enuOrderAction.OA_SELL_SHORT
+                    OrderActionFromString = IOrder.enuOrderAction.enuSellShort
                 Case Else
-                    OrderActionFromString = IOrder.enuOrderAction.OA_NONE
+                    OrderActionFromString = IOrder.enuOrderAction.enuNoAction
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
@@ -123,21 +123,21 @@ Public Class CTranscendUtils
 
         Try
             Select Case nOrderType
-                Case IOrder.enuOrderType.OT_LMT
+                Case IOrder.enuOrderType.enuLimit
                     OrderTypeToChar = "1"
-                Case IOrder.enuOrderType.OT_MOO
+                Case IOrder.enuOrderType.enuMarketOpen
                     OrderTypeToChar = "Z"
-                Case IOrder.enuOrderType.OT_MARKET
+                Case IOrder.enuOrderType.enuMarket
                     OrderTypeToChar = "2"
-                Case IOrder.enuOrderType.OT_TRAILING_STOP
+                Case IOrder.enuOrderType.enuTrailingStop
                     OrderTypeToChar = "Y"
-                Case IOrder.enuOrderType.OT_STOP
+                Case IOrder.enuOrderType.enuStopMarket
                     OrderTypeToChar = "3"
-                Case IOrder.enuOrderType.OT_STOP_LIMIT
+                Case IOrder.enuOrderType.enuStopLimit
                     OrderTypeToChar = "4"
-                Case IOrder.enuOrderType.OT_MOC
+                Case IOrder.enuOrderType.enuMarketClose
                     OrderTypeToChar = "5"
-                Case IOrder.enuOrderType.OT_PEG_MRKT
+                Case IOrder.enuOrderType.enuReservePEG
                     OrderTypeToChar = "B"
                 Case Else
                     OrderTypeToChar = " "
@@ -159,23 +159,23 @@ Public Class CTranscendUtils
         Try
             Select Case True
                 Case StrComp(sOrderType, "1", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_LMT
+                    OrderTypeFromChar = IOrder.enuOrderType.enuLimit
                 Case StrComp(sOrderType, "Z", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_MOO
+                    OrderTypeFromChar = IOrder.enuOrderType.enuMarketOpen
                 Case StrComp(sOrderType, "2", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_MARKET
+                    OrderTypeFromChar = IOrder.enuOrderType.enuMarket
                 Case StrComp(sOrderType, "Y", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_TRAILING_STOP
+                    OrderTypeFromChar = IOrder.enuOrderType.enuTrailingStop
                 Case StrComp(sOrderType, "3", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_STOP
+                    OrderTypeFromChar = IOrder.enuOrderType.enuStopMarket
                 Case StrComp(sOrderType, "4", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_STOP_LIMIT
+                    OrderTypeFromChar = IOrder.enuOrderType.enuStopLimit
                 Case StrComp(sOrderType, "5", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_MOC
+                    OrderTypeFromChar = IOrder.enuOrderType.enuMarketClose
                 Case StrComp(sOrderType, "B", CompareMethod.Text) = 0
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_PEG_MRKT
+                    OrderTypeFromChar = IOrder.enuOrderType.enuReservePEG
                 Case Else
-                    OrderTypeFromChar = IOrder.enuOrderType.OT_NONE
+                    OrderTypeFromChar = IOrder.enuOrderType.enuNoOrder
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
@@ -193,13 +193,13 @@ Public Class CTranscendUtils
 
         Try
             Select Case nOrderTIF
-                Case IOrder.enuTimeInForce.TIME_FORCE_DAY
+                Case IOrder.enuTimeInForce.enuDay
                     OrderTIFToChar = "0"
-                Case IOrder.enuTimeInForce.TIME_FORCE_GTC
+                Case IOrder.enuTimeInForce.enuGTC
                     OrderTIFToChar = "1"
-                Case IOrder.enuTimeInForce.TIME_FORCE_IOC
+                Case IOrder.enuTimeInForce.enuIOC
                     OrderTIFToChar = "3"
-                Case IOrder.enuTimeInForce.TIME_FORCE_FILL_OR_KILL
+                Case IOrder.enuTimeInForce.enuIOC
                     OrderTIFToChar = "2"
                 Case Else
                     OrderTIFToChar = " "
@@ -220,15 +220,15 @@ Public Class CTranscendUtils
         Try
             Select Case True
                 Case StrComp(sOrderTIF, "0", CompareMethod.Text) = 0
-                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_DAY
+                    OrderTIFFromChar = IOrder.enuTimeInForce.enuDay
                 Case StrComp(sOrderTIF, "1", CompareMethod.Text) = 0
-                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_GTC
+                    OrderTIFFromChar = IOrder.enuTimeInForce.enuGTC
                 Case StrComp(sOrderTIF, "3", CompareMethod.Text) = 0
-                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_IOC
+                    OrderTIFFromChar = IOrder.enuTimeInForce.enuIOC
                 Case StrComp(sOrderTIF, "2", CompareMethod.Text) = 0
-                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_FILL_OR_KILL
+                    OrderTIFFromChar = IOrder.enuTimeInForce.enuIOC
                 Case Else
-                    OrderTIFFromChar = IOrder.enuTimeInForce.TIME_FORCE_NONE
+                    OrderTIFFromChar = IOrder.enuTimeInForce.enuNone
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
@@ -248,30 +248,30 @@ Public Class CTranscendUtils
         Try
             Select Case True
                 Case StrComp("0", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Filled
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuted
                 Case StrComp("1", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_PartiallyFilled
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuting
                 Case StrComp("2", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Canceled
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderCanceled
                 Case StrComp("4", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Pending
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderSubmitted
                 Case StrComp("5", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Filled
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuted
                 Case StrComp("6", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Suspended
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderStopped
                 Case StrComp("7", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Pending
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderSubmitted
                 Case StrComp("8", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Rejected
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderRejected
                 ' Letter codes match in either case, so "a" also gives OE_Acknowledged.
                 Case StrComp("A", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Acknowledged
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderAcknowleged
                 Case StrComp("E", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_PendingReplace
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderReplacePlaced
                 Case StrComp("S", sOrderStatus, CompareMethod.Text) = 0
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Replaced
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderLive
                 Case Else
-                    OrderEventFromString = IOrder.enuOrderEvent.OE_Nothing
+                    OrderEventFromString = IOrder.enuOrderEvent.enuOrderNotSubmitted
             End Select
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)

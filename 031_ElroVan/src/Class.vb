@@ -35,4 +35,20 @@ Public Class CFixWorkMsg
 
 
   Public IsOrderFlow As Boolean
+
+  ''' <summary>A received message to process on its connection (CFixServer.ProcessMessage).</summary>
+  Public Sub New(ByVal oConnection As CFixConnection, ByVal oMsg As CMessage)
+    Connection = oConnection
+    Msg = oMsg
+  End Sub
+
+  ''' <summary>A message framed for the socket (CFixConnection.SendMsg): its bytes and what its log lines need.</summary>
+  Public Sub New(ByVal abDataBytes() As Byte, ByVal sAccount As String, ByVal sUserID As String, ByVal bLogInMainAccountFile As Boolean, ByVal bIsOrderFlow As Boolean, ByVal oMsg As CMessage)
+    DataBytes = abDataBytes
+    Account = sAccount
+    UserID = sUserID
+    LogInMainAccountFile = bLogInMainAccountFile
+    IsOrderFlow = bIsOrderFlow
+    Msg = oMsg
+  End Sub
 End Class

@@ -12,6 +12,9 @@ Friend Module modConstants
 	Friend Const SOH3 As Char = Chr(3) 'divides name value pairs in an msg3 message
 	Friend Const SOH4 As Char = Chr(4) 'divides name from value in a name-value pair sent to Cerebellum over the FIX pipeline
 	Friend Const MLEGSYMBOLCHAR As Char = "|"c
+	' The field end that the message builders write (the FIX field delimiter, SOH).
+	Friend Const msFIELD_DELIMETER As String = SOH
+	Friend Const cFIX_DELIMITER As String = SOH
 
 	''' <summary>
 	''' Custom tags sit in the FIX user-defined range 5000-9999, clear of standard tags, and are

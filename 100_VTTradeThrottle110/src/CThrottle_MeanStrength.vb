@@ -210,7 +210,7 @@ Public Class CThrottle_MeanStrength
                     oFuncSym = New tSymbol
                     oSym = New tSymbol
                     ' A group root that does not resolve as a future is left out of the ranking.
-                    If goOTProcessCallback.ResolveSymbolEx(sSym, "", "", enuSymbolType.Future, oFuncSym, oSym) Then
+                    If goOTProcessCallback.ResolveSymbolEx(sSym, "", "", enuSymbolType.enuSymbolTypeFuture, oFuncSym, oSym) Then
                         oSafeCallsVT_NoUPTicks.Add(dOverallMatch, oSym)
                     End If
                 End If

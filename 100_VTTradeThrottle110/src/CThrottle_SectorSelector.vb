@@ -630,7 +630,7 @@ Public Class CThrottle_SectorSelector
                     oSymbol = New ZenveLor.tSymbol
 
                     ' Process through OT to get the symbol evaluated.
-                    bResult = goOTProcessCallback.ResolveSymbolEx(asETFs(cETF), "", "", ZenveLor.enuSymbolType.ST_Future Or ZenveLor.enuSymbolType.ST_Stock Or ZenveLor.enuSymbolType.ST_Option, oPairLong, oSymbol)
+                    bResult = goOTProcessCallback.ResolveSymbolEx(asETFs(cETF), "", "", ZenveLor.enuSymbolType.enuSymbolTypeFuture Or ZenveLor.enuSymbolType.enuSymbolTypeStock Or ZenveLor.enuSymbolType.enuSymbolTypeOption, oPairLong, oSymbol)
                     If bResult Then
 
 
@@ -663,7 +663,7 @@ Public Class CThrottle_SectorSelector
                     sDebugText &= sETF & ": PASS" & vbCrLf
                     If nMethod = enuCalcSectorMethod.enuSymbol Then
                         oSymbol = New ZenveLor.tSymbol
-                        If goOTProcessCallback.ResolveSymbolEx(sETF, "", "", ZenveLor.enuSymbolType.ST_Future Or ZenveLor.enuSymbolType.ST_Stock Or ZenveLor.enuSymbolType.ST_Option, oPairLong, oSymbol) Then
+                        If goOTProcessCallback.ResolveSymbolEx(sETF, "", "", ZenveLor.enuSymbolType.enuSymbolTypeFuture Or ZenveLor.enuSymbolType.enuSymbolTypeStock Or ZenveLor.enuSymbolType.enuSymbolTypeOption, oPairLong, oSymbol) Then
                             colPassedTrades.Add(oSymbol)
                         End If
                     Else
@@ -692,7 +692,7 @@ Public Class CThrottle_SectorSelector
 
                     ' Process through OT to get the symbol evaluated.
                     Dim sGroup = ""
-                    bResult = goOTProcessCallback.ResolveSymbolEx(asETFs(cETF), "", "", ZenveLor.enuSymbolType.ST_Future Or ZenveLor.enuSymbolType.ST_Stock Or ZenveLor.enuSymbolType.ST_Option, oPairLong, oSymbol)
+                    bResult = goOTProcessCallback.ResolveSymbolEx(asETFs(cETF), "", "", ZenveLor.enuSymbolType.enuSymbolTypeFuture Or ZenveLor.enuSymbolType.enuSymbolTypeStock Or ZenveLor.enuSymbolType.enuSymbolTypeOption, oPairLong, oSymbol)
                     ' The group is set before the formula runs and before the resolve result is
                     ' checked, because the averaging below keys on oSymbol.sGroup.
                     oSymbol.sGroup = asGroups(cETF)
@@ -733,7 +733,7 @@ Public Class CThrottle_SectorSelector
                     If nVal > 0 AndAlso Not srtPassList2.ContainsKey(nVal) Then
                         oPairLong = New ZenveLor.tSymbol
                         oSymbol = New ZenveLor.tSymbol
-                        If goOTProcessCallback.ResolveSymbolEx(sETF, "", "", ZenveLor.enuSymbolType.ST_Group, oPairLong, oSymbol) Then
+                        If goOTProcessCallback.ResolveSymbolEx(sETF, "", "", ZenveLor.enuSymbolType.enuSymbolTypeGroup, oPairLong, oSymbol) Then
                             oSymbol.sGroup = sETF
                             srtPassList2.Add(nVal, oSymbol)
                         End If

@@ -501,7 +501,7 @@ Public Class CTradeEqualizer
         If moOTUtility Is Nothing Then Exit Function
         If moTradeThrottle Is Nothing Then Exit Function
         ' In simulation mode the calculation runs even while the form is hidden.
-        If Not goGlobals.Mode = enuMode.enuSimulation Then
+        If Not goGlobals.Mode = enuMode.SIMULATION_MODE Then
             If moTradeThrottle.Visible = False Then Exit Function
         End If
 
@@ -567,7 +567,7 @@ Public Class CTradeEqualizer
         anThrottleTrades = goBrokerManager.TradePlanManager.ThrottleTrades
 
         'Calculate if any option chains, that do not exist yet, could exist after updating data.
-        If goGlobals.Mode = enuMode.enuTrades AndAlso Not bSkipExpensiveCalculations Then
+        If goGlobals.Mode = enuMode.TRADES_MODE AndAlso Not bSkipExpensiveCalculations Then
             ' Option chains are refreshed only in trades mode, only on full runs, and only when
             ' the plan is "(Strategy)" or an option-target template. SelectedItem must be set, or
             ' ToString fails on Nothing.
@@ -576,7 +576,7 @@ Public Class CTradeEqualizer
                 If Not bThrottleByFL Then
                     oStrategy = goBrokerManager.TradePlanManager.TradePlanTemplate(moTradeThrottle.ctlThrottleSettings1.cmbTradeplan.SelectedItem.ToString)
                     If Not oStrategy Is Nothing Then
-                        bThrottleByFL = (oStrategy.Target = ITradePlanTemplate.enuTemplateTarget.Option)
+                        bThrottleByFL = (oStrategy.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions)
                     End If
                 End If
 
@@ -838,7 +838,7 @@ Public Class CTradeEqualizer
                     oEvent = New ManualResetEventSlim(False)
                     ' The event is passed as the async state, and UpdateOptionChainComplete sets
                     ' it.
-                    goOptionsDataManager.BeginUpdateOptionable(atSymbolsLong(nLong).sSymbol, atSymbolsLong(nLong).sCountry, atSymbolsLong(nLong).sExchange, enuSymbolType.enuOption, True, False, oEvent, AddressOf UpdateOptionChainComplete)
+                    goOptionsDataManager.BeginUpdateOptionable(atSymbolsLong(nLong).sSymbol, atSymbolsLong(nLong).sCountry, atSymbolsLong(nLong).sExchange, enuSymbolType.enuSymbolTypeOption, True, False, oEvent, AddressOf UpdateOptionChainComplete)
                     aoEvents(nIndex) = oEvent
                     aoHandles(nIndex) = oEvent.WaitHandle
                     nIndex += 1
@@ -846,7 +846,7 @@ Public Class CTradeEqualizer
 
                 For nShort = 0 To atSymbolsShort.Length - 1
                     oEvent = New ManualResetEventSlim(False)
-                    goOptionsDataManager.BeginUpdateOptionable(atSymbolsShort(nShort).sSymbol, atSymbolsShort(nShort).sCountry, atSymbolsShort(nShort).sExchange, enuSymbolType.enuOption, True, False, oEvent, AddressOf UpdateOptionChainComplete)
+                    goOptionsDataManager.BeginUpdateOptionable(atSymbolsShort(nShort).sSymbol, atSymbolsShort(nShort).sCountry, atSymbolsShort(nShort).sExchange, enuSymbolType.enuSymbolTypeOption, True, False, oEvent, AddressOf UpdateOptionChainComplete)
                     aoEvents(nIndex) = oEvent
                     aoHandles(nIndex) = oEvent.WaitHandle
                     nIndex += 1
@@ -997,12 +997,12 @@ Public Class CTradeEqualizer
             For nSymbol = 0 To atSymbols.Length - 1
                 ' Confirming signals older than the in-bars limit are dropped. An empty box leaves
                 ' the limit at 0, so any such signal with more than 0 bars is dropped.
-                If anSignals(nSymbol) = enuSignals.enuIsIn OrElse anSignals(nSymbol) = enuSignals.enuIsOut Then
+                If anSignals(nSymbol) = enuSignals.enuSignalsTradingLong OrElse anSignals(nSymbol) = enuSignals.enuSignalsTradingShort Then
                     oAnalyze = goAnalyzeServer.GetReference(atSymbols(nSymbol).sSymbol, atSymbols(nSymbol).sCountry, atSymbols(nSymbol).sExchange, atSymbols(nSymbol).nSymbolType, Nothing)
-                    oAnalyze.GetSignalInfo(nPeriodicity, nCompression, bHaveSignals, (goGlobals.Mode = enuMode.enuSimulation), goGlobals.OT_Now, nProbability, nSigStrength, nSigBars, nOriginalBars, nNSD, nOriginalSigBars, nOrigTotalPipe, sTempAnalysis, nIDSig, nLevelID)
+                    oAnalyze.GetSignalInfo(nPeriodicity, nCompression, bHaveSignals, (goGlobals.Mode = enuMode.SIMULATION_MODE), goGlobals.OT_Now, nProbability, nSigStrength, nSigBars, nOriginalBars, nNSD, nOriginalSigBars, nOrigTotalPipe, sTempAnalysis, nIDSig, nLevelID)
 
                     If nSigBars > nInBars Then
-                        anSignals(nSymbol) = enuSignals.enuNoSignal
+                        anSignals(nSymbol) = enuSignals.enuSignalsNone
                     End If
                 End If
             Next
@@ -1021,7 +1021,7 @@ Public Class CTradeEqualizer
                 oSymbol = atSymbols(nSymbol)
 
                 ' Only stocks, futures and forex are considered.
-                If oSymbol.nSymbolType = enuSymbolType.enuStock OrElse oSymbol.nSymbolType = enuSymbolType.enuFutures OrElse oSymbol.nSymbolType = enuSymbolType.enuForex Then
+                If oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock OrElse oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeForex Then
                     If bLong Then
                         If bTradeList OrElse ThrottleTradeSymbol(True, oSymbol, oSignals, oPatterns, sSignalGrade, nPeriodicity, nCompression) Then
                             ' ContainsValue stops a symbol that passes at several priority levels
@@ -1092,27 +1092,27 @@ Public Class CTradeEqualizer
             Select Case sAllowSignal
                 Case "F"
                     'FORMING
-                    If moTradeThrottle.chkFormingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsFmBuy, nSignal = enuSignals.enuIsFmSell))
+                    If moTradeThrottle.chkFormingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsPendingLong, nSignal = enuSignals.enuSignalsPendingShort))
                 Case "N"
                     'NEW
-                    If moTradeThrottle.chkNewSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsBuy, nSignal = enuSignals.enuIsSell))
+                    If moTradeThrottle.chkNewSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsLong, nSignal = enuSignals.enuSignalsShort))
                 Case "R"
                     'REINFORCING
-                    If moTradeThrottle.chkReinforcingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuReinforcingBuy, nSignal = enuSignals.enuReinforcingSell))
+                    If moTradeThrottle.chkReinforcingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsReinforcingLong, nSignal = enuSignals.enuSignalsReinforcingShort))
                 Case "I"
                     'CONFIRMING
-                    If moTradeThrottle.chkInSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsIn, nSignal = enuSignals.enuIsOut))
+                    If moTradeThrottle.chkInSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsTradingLong, nSignal = enuSignals.enuSignalsTradingShort))
                 Case "C"
                     'CONTINUING
-                    If moTradeThrottle.chkPattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuBullish, nPattern = enuPatternDirection.enuBearish))
+                    If moTradeThrottle.chkPattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent))
             End Select
         Else
             ' Without priority, any enabled signal type is enough.
-            If moTradeThrottle.chkFormingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsFmBuy, nSignal = enuSignals.enuIsFmSell))
-            If Not bSuccess AndAlso moTradeThrottle.chkNewSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsBuy, nSignal = enuSignals.enuIsSell))
-            If Not bSuccess AndAlso moTradeThrottle.chkReinforcingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuReinforcingBuy, nSignal = enuSignals.enuReinforcingSell))
-            If Not bSuccess AndAlso moTradeThrottle.chkInSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuIsIn, nSignal = enuSignals.enuIsOut))
-            If Not bSuccess AndAlso moTradeThrottle.chkPattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuBullish, nPattern = enuPatternDirection.enuBearish))
+            If moTradeThrottle.chkFormingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsPendingLong, nSignal = enuSignals.enuSignalsPendingShort))
+            If Not bSuccess AndAlso moTradeThrottle.chkNewSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsLong, nSignal = enuSignals.enuSignalsShort))
+            If Not bSuccess AndAlso moTradeThrottle.chkReinforcingSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsReinforcingLong, nSignal = enuSignals.enuSignalsReinforcingShort))
+            If Not bSuccess AndAlso moTradeThrottle.chkInSignal.Checked Then bSuccess = CBool(IIf(bLong, nSignal = enuSignals.enuSignalsTradingLong, nSignal = enuSignals.enuSignalsTradingShort))
+            If Not bSuccess AndAlso moTradeThrottle.chkPattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent))
         End If
 
         'If not meeting the single signal then get out.
@@ -1123,15 +1123,15 @@ Public Class CTradeEqualizer
             ' Require-signal also applies when the match came from a pattern, so a pattern-only
             ' match fails without a signal in the trade direction.
             If bLong Then
-                bSuccess = (nSignal = enuSignals.enuIsFmBuy) OrElse (nSignal = enuSignals.enuIsBuy) OrElse (nSignal = enuSignals.enuReinforcingBuy) OrElse (nSignal = enuSignals.enuIsIn)
+                bSuccess = (nSignal = enuSignals.enuSignalsPendingLong) OrElse (nSignal = enuSignals.enuSignalsLong) OrElse (nSignal = enuSignals.enuSignalsReinforcingLong) OrElse (nSignal = enuSignals.enuSignalsTradingLong)
             Else
-                bSuccess = (nSignal = enuSignals.enuIsFmSell) OrElse (nSignal = enuSignals.enuIsSell) OrElse (nSignal = enuSignals.enuReinforcingSell) OrElse (nSignal = enuSignals.enuIsOut)
+                bSuccess = (nSignal = enuSignals.enuSignalsPendingShort) OrElse (nSignal = enuSignals.enuSignalsShort) OrElse (nSignal = enuSignals.enuSignalsReinforcingShort) OrElse (nSignal = enuSignals.enuSignalsTradingShort)
             End If
         End If
         If Not bSuccess Then Exit Function
 
         'If required then symbol must have a chart pattern
-        If moTradeThrottle.chkRequirePattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuBullish, nPattern = enuPatternDirection.enuBearish))
+        If moTradeThrottle.chkRequirePattern.Checked Then bSuccess = CBool(IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent))
 
         ThrottleTradeSymbol = bSuccess
     End Function
@@ -1209,7 +1209,7 @@ Public Class CTradeEqualizer
         For nSymbol = 0 To nTradesIn - 1
             oTrade = colTradesIn.Item(nSymbol)
             bValid = True
-            If oTrade.nSymbolType = enuSymbolType.enuStock Then
+            If oTrade.nSymbolType = enuSymbolType.enuSymbolTypeStock Then
                 'Min Short Price Check.
                 'NOTE: Only check this if data is available. If not, let the trade through.
                 oDP = moDataManager.GetDP(oTrade.sSymbol, oTrade.sCountry, oTrade.sExchange, oTrade.nSymbolType, nPeriodicity, nCompression)
@@ -1227,7 +1227,7 @@ Public Class CTradeEqualizer
                             oRT = moDataManager.GetDataObject(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
                             If Not oRT Is Nothing Then
-                                dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.fldBid) - oRT.GetRTFieldDouble(enuField.fldAsk))
+                                dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.enuFieldBid) - oRT.GetRTFieldDouble(enuField.enuFieldAsk))
                                 If moTradeThrottle.mbMaxBidAskPercent Then
                                     ' Percent mode compares the spread with the last close.
                                     ' Example: bid 9.95, ask 10.05 and close 10 give 1%.
@@ -1383,7 +1383,7 @@ Public Class CTradeEqualizer
             End If
 
             'NEED MARGIN FOR THE MAX LOSS OF AN OPTION SPACE.
-            If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.Option Then
+            If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                 ' Option-target plans need option support and symbol info; otherwise the quantity
                 ' is 0.
                 If Not oDP.SupportsOptions Then Exit Function
@@ -1393,7 +1393,7 @@ Public Class CTradeEqualizer
                 oTradeSize = New CTradeSize(oSymbol, dEndDate, dLastClose, 0, goBrokerManager.DefaultBroker.OrderSupport(), sProfile, False)
 
                 If oStrategy.OptionSearchSettings.SearchOptionSpace Then
-                    oOptionPlan = goBrokerManager.TradePlanManager.FindOptionPlan(oTemplate, oDP, nEndRec, bLong, 100, (goGlobals.Mode = enuMode.enuTrades), bUpdateOptionsData)
+                    oOptionPlan = goBrokerManager.TradePlanManager.FindOptionPlan(oTemplate, oDP, nEndRec, bLong, 100, (goGlobals.Mode = enuMode.TRADES_MODE), bUpdateOptionsData)
                     If oOptionPlan Is Nothing Then Exit Function
                     dActualMargin = COrderUtils.RoundPrice(oTradeSize.Margin(oDP, nEndRec, oOptionPlan), oDP.TickSize)
                 Else
@@ -1418,7 +1418,7 @@ Public Class CTradeEqualizer
             End If
         End If
 
-        If oDP.SymbolType = enuSymbolType.enuStock Then
+        If oDP.SymbolType = enuSymbolType.enuSymbolTypeStock Then
 
             ' In confirm-all mode the min-short-price and spread limits are applied here, and a
             ' failing stock gets 0.
@@ -1432,7 +1432,7 @@ Public Class CTradeEqualizer
                     oRT = moDataManager.GetDataObject(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
                     If Not oRT Is Nothing Then
-                        dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.fldBid) - oRT.GetRTFieldDouble(enuField.fldAsk))
+                        dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.enuFieldBid) - oRT.GetRTFieldDouble(enuField.enuFieldAsk))
                         If moTradeThrottle.mbMaxBidAskPercent Then
                             If dBidAskSpread / dLastClose * 100 > moTradeThrottle.mfMaxBidAskSpread Then Exit Function
                         Else
@@ -1471,7 +1471,7 @@ Public Class CTradeEqualizer
             End If
 
             dFundsNeeded = CalcStocksOpenPL(Math.Abs(nQuantity), dLastClose)
-        ElseIf oDP.SymbolType = enuSymbolType.enuFutures OrElse oDP.SymbolType = enuSymbolType.enuForex Then
+        ElseIf oDP.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             If Not oDP.ProfitData Is Nothing Then
                 dMargin = oDP.ProfitData.Margin
                 If dMargin > 0 Then
@@ -1480,7 +1480,7 @@ Public Class CTradeEqualizer
                     nQuantity = CInt(Math.Floor((dInitialBP) / 100 * fAllocation / dMargin))
 
                     ' Forex is rounded down to whole lots.
-                    If oDP.SymbolType = enuSymbolType.enuForex AndAlso Not oDP.ProfitData Is Nothing AndAlso oDP.ProfitData.LotSize > 0 Then nQuantity = CInt(Math.Floor(nQuantity / oDP.ProfitData.LotSize) * oDP.ProfitData.LotSize)
+                    If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex AndAlso Not oDP.ProfitData Is Nothing AndAlso oDP.ProfitData.LotSize > 0 Then nQuantity = CInt(Math.Floor(nQuantity / oDP.ProfitData.LotSize) * oDP.ProfitData.LotSize)
                     dFundsNeeded = CalcMarginBasedInvestment(Math.Abs(nQuantity), dMargin)
                 End If
             End If
@@ -1664,7 +1664,7 @@ Public Class CTradeEqualizer
                 bSkipCalculations = Not (goWorld.AnalysisComplete AndAlso dLastBarDate > mdLastExpensiveCalculation)
             End If
             ' Outside trades mode the expensive work is always skipped.
-            If goGlobals.Mode <> enuMode.enuTrades Then bSkipCalculations = True
+            If goGlobals.Mode <> enuMode.TRADES_MODE Then bSkipCalculations = True
 
             Call ObtainCurrentThrottlePositions(False, False, enuCalculationAction.enuConfirmation, bSkipCalculations, sDummy1, sDummy2, Nothing)
             ' The stamp advances only after a full run; seconds mode stores the clock time and bar

@@ -217,7 +217,7 @@ Public Class CTradeThrottle
             ' An automatic request needs the enable box for the current mode. A manual request
             ' always passes.
             If bAutoPlay Then
-                If goGlobals.Mode = enuMode.Simulation Then
+                If goGlobals.Mode = enuMode.SIMULATION_MODE Then
                     If Not mfrmUI.chkEnableAutoSIM.Checked Then Exit Sub
                 Else
                     If Not mfrmUI.chkEnableAutoTrade.Checked Then Exit Sub
@@ -691,7 +691,7 @@ Public Class CTradeThrottle
 
         ' Outside simulation a hidden window does no work. In simulation the calculation runs even
         ' while hidden.
-        If goGlobals.Mode <> enuMode.Simulation AndAlso Not moTradeThrottle.Visible Then Exit Function
+        If goGlobals.Mode <> enuMode.SIMULATION_MODE AndAlso Not moTradeThrottle.Visible Then Exit Function
 
         sProfile = moOTUtility.ProfileName
         moOTUtility.GetCurrentSignalsAndPatterns(tLongSymbols, qLSignals, qLPatterns, sAllowedPatterns, tShortSymbols, qSSignals, qSPatterns, sAllowedPatterns2, bAnalysisComplete)
@@ -833,7 +833,7 @@ Public Class CTradeThrottle
                                 If Not colShorts.ContainsKey(nShortTrades) Then Exit For
 
                                 tPackSymbol = colShorts(nShortTrades)
-                                eOrderAction = IOrder.enuOrderAction.enuShort
+                                eOrderAction = IOrder.enuOrderAction.enuSellShort
                                 nShortTrades += 1
                                 nShort += 1
                                 bPackTrade = True
@@ -1087,13 +1087,13 @@ Public Class CTradeThrottle
 
                 ' Only "In" signals are aged. The signal is cleared in the caller's array, so the
                 ' later filters and the display also see None.
-                If anSignals(nPtr) = enuSignals.EnterLongIn _
-                   OrElse anSignals(nPtr) = enuSignals.EnterShortIn Then
+                If anSignals(nPtr) = enuSignals.enuSignalsTradingLong _
+                   OrElse anSignals(nPtr) = enuSignals.enuSignalsTradingShort Then
                     oAnalyze = goAnalyzeServer.GetReference(atSymbols(nPtr).sSymbol, atSymbols(nPtr).sCountry, atSymbols(nPtr).sExchange, atSymbols(nPtr).nSymbolType, Nothing)
-                    oAnalyze.GetSignalInfo(nPeriodicity, nCompression, bSignalOnly, goGlobals.Mode = enuMode.Simulation, goGlobals.OT_Now, nNotUsed1, nNotUsedShort1, nSignalAge, nNotUsed2, nNotUsedShort2, nNotUsed3, nNotUsed4, sAgeType, nSignal2, nSignal3)
+                    oAnalyze.GetSignalInfo(nPeriodicity, nCompression, bSignalOnly, goGlobals.Mode = enuMode.SIMULATION_MODE, goGlobals.OT_Now, nNotUsed1, nNotUsedShort1, nSignalAge, nNotUsed2, nNotUsedShort2, nNotUsed3, nNotUsed4, sAgeType, nSignal2, nSignal3)
 
                     If nSignalAge > nInBars Then
-                        anSignals(nPtr) = enuSignals.None
+                        anSignals(nPtr) = enuSignals.enuSignalsNone
                     End If
 
                 End If
@@ -1113,9 +1113,9 @@ Public Class CTradeThrottle
                 tSymbol = atSymbols(nPtr)
 
                 ' Only equities, futures and options can become throttle candidates.
-                If (tSymbol.nSymbolType = enuSymbolType.Equity) _
-                   OrElse (tSymbol.nSymbolType = enuSymbolType.Future) _
-                   OrElse (tSymbol.nSymbolType = enuSymbolType.Option) _
+                If (tSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock) _
+                   OrElse (tSymbol.nSymbolType = enuSymbolType.enuSymbolTypeFuture) _
+                   OrElse (tSymbol.nSymbolType = enuSymbolType.enuSymbolTypeOption) _
                    Then
 
                     If bLong Then
@@ -1209,56 +1209,56 @@ Public Class CTradeThrottle
             Select Case sAllowSignal
                 Case "F"
                     If moTradeThrottle.chkFormingSignal.Checked Then
-                        bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongForming, nSignal = enuSignals.EnterShortForming)
+                        bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsPendingLong, nSignal = enuSignals.enuSignalsPendingShort)
                     End If
 
                 Case "N"
                     If moTradeThrottle.chkNewSignal.Checked Then
-                        bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongNew, nSignal = enuSignals.EnterShortNew)
+                        bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsLong, nSignal = enuSignals.enuSignalsShort)
                     End If
 
                 Case "R"
                     If moTradeThrottle.chkReinforcingSignal.Checked Then
-                        bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongReinforces, nSignal = enuSignals.EnterShortReinforces)
+                        bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsReinforcingLong, nSignal = enuSignals.enuSignalsReinforcingShort)
                     End If
 
                 Case "I"
                     If moTradeThrottle.chkInSignal.Checked Then
-                        bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongIn, nSignal = enuSignals.EnterShortIn)
+                        bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsTradingLong, nSignal = enuSignals.enuSignalsTradingShort)
                     End If
 
                 Case "C"
                     If moTradeThrottle.chkPattern.Checked Then
-                        bThrottle = IIf(bLong, nPattern = enuPatternDirection.Long, nPattern = enuPatternDirection.Short)
+                        bThrottle = IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent)
                     End If
             End Select
         Else
             ' No Priority Signal Checking
             If moTradeThrottle.chkFormingSignal.Checked Then
-                bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongForming, nSignal = enuSignals.EnterShortForming)
+                bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsPendingLong, nSignal = enuSignals.enuSignalsPendingShort)
             End If
 
             If Not bThrottle Then
                 If moTradeThrottle.chkNewSignal.Checked Then
-                    bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongNew, nSignal = enuSignals.EnterShortNew)
+                    bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsLong, nSignal = enuSignals.enuSignalsShort)
                 End If
             End If
 
             If Not bThrottle Then
                 If moTradeThrottle.chkReinforcingSignal.Checked Then
-                    bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongReinforces, nSignal = enuSignals.EnterShortReinforces)
+                    bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsReinforcingLong, nSignal = enuSignals.enuSignalsReinforcingShort)
                 End If
             End If
 
             If Not bThrottle Then
                 If moTradeThrottle.chkInSignal.Checked Then
-                    bThrottle = IIf(bLong, nSignal = enuSignals.EnterLongIn, nSignal = enuSignals.EnterShortIn)
+                    bThrottle = IIf(bLong, nSignal = enuSignals.enuSignalsTradingLong, nSignal = enuSignals.enuSignalsTradingShort)
                 End If
             End If
 
             If Not bThrottle Then
                 If moTradeThrottle.chkPattern.Checked Then
-                    bThrottle = IIf(bLong, nPattern = enuPatternDirection.Long, nPattern = enuPatternDirection.Short)
+                    bThrottle = IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent)
                 End If
             End If
         End If
@@ -1268,9 +1268,9 @@ Public Class CTradeThrottle
         ' Matching Signal and Pattern check
         If moTradeThrottle.chkRequireSignal.Checked Then
             If bLong Then
-                bThrottle = (nSignal = enuSignals.EnterLongForming OrElse nSignal = enuSignals.EnterLongNew OrElse nSignal = enuSignals.EnterLongReinforces OrElse nSignal = enuSignals.EnterLongIn)
+                bThrottle = (nSignal = enuSignals.enuSignalsPendingLong OrElse nSignal = enuSignals.enuSignalsLong OrElse nSignal = enuSignals.enuSignalsReinforcingLong OrElse nSignal = enuSignals.enuSignalsTradingLong)
             Else
-                bThrottle = (nSignal = enuSignals.EnterShortForming OrElse nSignal = enuSignals.EnterShortNew OrElse nSignal = enuSignals.EnterShortReinforces OrElse nSignal = enuSignals.EnterShortIn)
+                bThrottle = (nSignal = enuSignals.enuSignalsPendingShort OrElse nSignal = enuSignals.enuSignalsShort OrElse nSignal = enuSignals.enuSignalsReinforcingShort OrElse nSignal = enuSignals.enuSignalsTradingShort)
             End If
         End If
 
@@ -1278,7 +1278,7 @@ Public Class CTradeThrottle
 
         ' Requiring a pattern can still reject a trade that matched on a signal.
         If moTradeThrottle.chkRequirePattern.Checked Then
-            bThrottle = IIf(bLong, nPattern = enuPatternDirection.Long, nPattern = enuPatternDirection.Short)
+            bThrottle = IIf(bLong, nPattern = enuPatternDirection.enuLongCurrent, nPattern = enuPatternDirection.enuShortCurrent)
         End If
 
         Return bThrottle
@@ -1400,7 +1400,7 @@ Public Class CTradeThrottle
 
                 ' Only equities are screened. Other types, and equities with no data or no
                 ' positive close, always pass.
-                If .nSymbolType = enuSymbolType.Equity Then
+                If .nSymbolType = enuSymbolType.enuSymbolTypeStock Then
 
                     oDP = moDataManager.GetDP(.sSymbol, .sCountry, .sExchange, .nSymbolType, nPeriodicity, nCompression)
                     If Not oDP Is Nothing AndAlso oDP.NumRec > 0 Then
@@ -1415,7 +1415,7 @@ Public Class CTradeThrottle
                                 oRT = moDataManager.GetDataObject(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
                                 If Not oRT Is Nothing Then
 
-                                    dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.Ask) - oRT.GetRTFieldDouble(enuField.Bid))
+                                    dBidAskSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.enuFieldAsk) - oRT.GetRTFieldDouble(enuField.enuFieldBid))
 
                                     If moTradeThrottle.mbMaxBidAskPercent Then
                                         ' Percent mode compares the spread to the close: bid 9.95
@@ -1599,7 +1599,7 @@ Public Class CTradeThrottle
                 oStrategy = goBrokerManager.TradePlanManager.TradePlanTemplate(moTradeThrottle.cmbTradeplan.SelectedItem.ToString)
             End If
 
-            If oStrategy.Target = ITradePlanTemplate.enuTemplateTarget.Options Then
+            If oStrategy.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
 
                 If Not oDP.SupportsOptions Then Return 0
 
@@ -1631,7 +1631,7 @@ Public Class CTradeThrottle
         End If
 
 
-        If oDP.SymbolType = enuSymbolType.Equity Then
+        If oDP.SymbolType = enuSymbolType.enuSymbolTypeStock Then
 
             ' With chkAny checked, the short-price and spread limits are also enforced here, and a
             ' rejected equity gets quantity 0.
@@ -1645,7 +1645,7 @@ Public Class CTradeThrottle
 
                     If Not oRT Is Nothing Then
 
-                        dSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.Ask) - oRT.GetRTFieldDouble(enuField.Bid))
+                        dSpread = Math.Abs(oRT.GetRTFieldDouble(enuField.enuFieldAsk) - oRT.GetRTFieldDouble(enuField.enuFieldBid))
 
                         If moTradeThrottle.mbMaxBidAskPercent Then
                             If (dSpread / dLastClose) * 100.0R > moTradeThrottle.mfMaxBidAskSpread Then Return 0
@@ -1690,7 +1690,7 @@ Public Class CTradeThrottle
 
             dFundsNeeded = Math.Abs(nQuantity * dLastClose)
 
-        ElseIf oDP.SymbolType = enuSymbolType.Future OrElse oDP.SymbolType = enuSymbolType.Option Then
+        ElseIf oDP.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse oDP.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 
             ' Exit Function returns 0 and leaves dFundsNeeded as the caller passed it. This also
             ' happens for symbol types other than those handled here.
@@ -1701,7 +1701,7 @@ Public Class CTradeThrottle
 
             nQuantity = CInt(Math.Floor(dInitialBP / 100.0R * fAllocation / dMargin))
 
-            If oDP.SymbolType = enuSymbolType.Option Then
+            If oDP.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 If Not oDP.ProfitData Is Nothing AndAlso oDP.ProfitData.LotSize > 0.0R Then
                     ' Option quantity is floored to a whole number of lots.
                     nQuantity = CInt(Math.Floor(nQuantity / oDP.ProfitData.LotSize) * oDP.ProfitData.LotSize)
@@ -1945,7 +1945,7 @@ Public Class CTradeThrottle
         End If
 
         ' Outside real time, expensive work is always skipped.
-        If goGlobals.Mode <> enuMode.RealTime Then bSkipExpensive = True
+        If goGlobals.Mode <> enuMode.REAL_MODE Then bSkipExpensive = True
 
         ObtainCurrentThrottlePositions(False, False, enuCalculationAction.enuConfirmation, bSkipExpensive, sProfile, Nothing)
 

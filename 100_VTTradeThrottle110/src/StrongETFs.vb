@@ -186,7 +186,7 @@ Public Class CThrottle_StrongETFs
             asETFs(nIndex) = asETFs(nIndex).Trim()
 
             oCompleteSymbol = New tSymbol
-            bOK = goOTProcessCallback.ResolveSymbolEx(asETFs(nIndex), "", "", enuSymbolType.enuMarketable, oResolvedSymbol, oCompleteSymbol)
+            bOK = goOTProcessCallback.ResolveSymbolEx(asETFs(nIndex), "", "", enuSymbolType.enuSymbolTypeStock, oResolvedSymbol, oCompleteSymbol)
             If bOK = True AndAlso GetVBAFloat(sVBAETFSelector, oCompleteSymbol, goGlobals.OT_Now(), False, nRunningValue, sErrorMsg) = True Then
                 ' Funds are keyed by score in a sorted list, which rejects duplicate keys. A
                 ' tied score is nudged up by 0.0001 until it is free, so both funds stay

@@ -90,7 +90,7 @@ Partial Public Class frmSectorSelector
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeExceptionInfo, True)
         End Try
     End Sub
-    Private Sub frmSectorSelector_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmSectorSelector_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Dim nativeExceptionInfo As String = String.Empty
         Try
             ' Any key pressed with Ctrl passes this check, so Ctrl+Shift+D and the like also act.

@@ -401,9 +401,9 @@ Partial Public Class frmTradeThrottle
             For nSignalIndex = 0 To atSymbols.Length - 1
 
                 ' Only chart symbols should filter trades...
-                If (atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.Equity Or _
-                        atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.Currency Or _
-                        atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.Futures) Then
+                If (atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock Or _
+                        atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex Or _
+                        atSymbols(nSignalIndex).nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture) Then
 
                     ' Assume we are going to add this element into consideration by 
                     bAddToList = True
@@ -438,10 +438,10 @@ Partial Public Class frmTradeThrottle
                         ' Loop through all the potential long trades for the current value
                         For Each tSymbol In colLongTrades.Values
                             If Equals(tSymbol, atSymbols(nSignalIndex)) Then
-                                bMatchFound = anSignals(nSignalIndex) = ZenveLor.enuSignals.Forming Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.New Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.Reinforcing Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.In
+                                bMatchFound = anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsPendingLong Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsLong Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsReinforcingLong Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsTradingLong
                                 Exit For
                             End If
                         Next
@@ -449,10 +449,10 @@ Partial Public Class frmTradeThrottle
                         ' Loop through all the potential short trades for the current value
                         For Each tSymbol In colShortTrades.Values
                             If Equals(tSymbol, atSymbols(nSignalIndex)) Then
-                                bMatchFound = anSignals(nSignalIndex) = ZenveLor.enuSignals.FormingShort Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.NewShort Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.ReinforcingShort Or _
-                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.InShort
+                                bMatchFound = anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsPendingShort Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsShort Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsReinforcingShort Or _
+                                              anSignals(nSignalIndex) = ZenveLor.enuSignals.enuSignalsTradingShort
                                 Exit For
                             End If
                         Next
@@ -470,7 +470,7 @@ Partial Public Class frmTradeThrottle
                         ' Loop through all the potential long trades for the current value
                         For Each tSymbol In colLongTrades.Values
                             If Equals(tSymbol, atSymbols(nSignalIndex)) Then
-                                bMatchFound = anPatterns(nSignalIndex) = ZenveLor.enuPatternDirection.Bullish
+                                bMatchFound = anPatterns(nSignalIndex) = ZenveLor.enuPatternDirection.enuLongCurrent
                                 Exit For
                             End If
                         Next
@@ -478,7 +478,7 @@ Partial Public Class frmTradeThrottle
                         ' Loop through all the potential short trades for the current value
                         For Each tSymbol In colShortTrades.Values
                             If Equals(tSymbol, atSymbols(nSignalIndex)) Then
-                                bMatchFound = anPatterns(nSignalIndex) = ZenveLor.enuPatternDirection.Bearish
+                                bMatchFound = anPatterns(nSignalIndex) = ZenveLor.enuPatternDirection.enuShortCurrent
                                 Exit For
                             End If
                         Next
@@ -500,16 +500,16 @@ Partial Public Class frmTradeThrottle
                         ' signals with 3 passing shows "New (3/10)". Signal values outside these
                         ' four cases are counted nowhere. The Allow check boxes do not change
                         ' these counts.
-                        Case ZenveLor.enuSignals.New, ZenveLor.enuSignals.NewShort
+                        Case ZenveLor.enuSignals.enuSignalsLong, ZenveLor.enuSignals.enuSignalsShort
                             nTotalNew += 1
                             If bAddToList Then nNew += 1
-                        Case ZenveLor.enuSignals.Forming, ZenveLor.enuSignals.FormingShort
+                        Case ZenveLor.enuSignals.enuSignalsPendingLong, ZenveLor.enuSignals.enuSignalsPendingShort
                             nTotalForming += 1
                             If bAddToList Then nForming += 1
-                        Case ZenveLor.enuSignals.Reinforcing, ZenveLor.enuSignals.ReinforcingShort
+                        Case ZenveLor.enuSignals.enuSignalsReinforcingLong, ZenveLor.enuSignals.enuSignalsReinforcingShort
                             nTotalReinforcing += 1
                             If bAddToList Then nReinforcing += 1
-                        Case ZenveLor.enuSignals.In, ZenveLor.enuSignals.InShort
+                        Case ZenveLor.enuSignals.enuSignalsTradingLong, ZenveLor.enuSignals.enuSignalsTradingShort
                             nTotalIn += 1
                             If bAddToList Then nIn += 1
                     End Select
@@ -517,8 +517,8 @@ Partial Public Class frmTradeThrottle
                     ' Patterns are counted separately from signals, so one symbol can count under
                     ' its signal type and under Chart Pattern. NoPattern and Continuing are never
                     ' counted.
-                    If anPatterns(nSignalIndex) <> ZenveLor.enuPatternDirection.NoPattern AndAlso _
-                        anPatterns(nSignalIndex) <> ZenveLor.enuPatternDirection.Continuing Then
+                    If anPatterns(nSignalIndex) <> ZenveLor.enuPatternDirection.enuNone AndAlso _
+                        anPatterns(nSignalIndex) <> ZenveLor.enuPatternDirection.enuBoth Then
                         nTotalPattern += 1
                         If bAddToList Then nPattern += 1
                     End If

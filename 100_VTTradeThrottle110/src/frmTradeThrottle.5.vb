@@ -10,19 +10,23 @@ Partial Public Class frmTradeThrottle
 #End Region
 
 #Region "Events"
-    Friend Delegate Sub IsOptionTradePlanEventHandler(ByRef bOption As Boolean)
-    Friend Delegate Sub OnChartSymbolEventHandler(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
-    Friend Delegate Sub OnChokeThrottleEventHandler()
-    Friend Delegate Sub OnCloseThrottleEventHandler()
-    Friend Delegate Sub OnExitThrottleEventHandler(ByRef bCancel As Boolean)
-    Friend Delegate Sub OnSubmitOrdersEventHandler(ByVal colTrades As SortedList(Of String, TypeThrottleTrade), ByVal bCloseTrades As Boolean)
-    Friend Delegate Sub OnTradeThrottleEventHandler(ByVal bAutoPlay As Boolean)
+    Public Delegate Sub IsOptionTradePlanEventHandler(ByRef bOption As Boolean)
+    Public Delegate Sub OnChartSymbolEventHandler(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+    Public Delegate Sub OnChokeThrottleEventHandler()
+    Public Delegate Sub OnCloseThrottleEventHandler()
+    Public Delegate Sub OnExitThrottleEventHandler(ByRef bCancel As Boolean)
+    Public Delegate Sub OnSubmitOrdersEventHandler(ByVal colTrades As SortedList(Of String, TypeThrottleTrade), ByVal bCloseTrades As Boolean)
+    Public Delegate Sub OnTradeThrottleEventHandler(ByVal bAutoPlay As Boolean)
 
-    Friend Delegate Sub OnUpdateThrottleStatusEventHandler()
-    Friend Delegate Sub OnUpdateTradeThrottlePotentialEventHandler(ByVal bUseAllBP As Boolean)
+    Public Delegate Sub OnUpdateThrottleStatusEventHandler()
+    Public Delegate Sub OnUpdateTradeThrottlePotentialEventHandler(ByVal bUseAllBP As Boolean)
 #End Region
 
 #Region "Member Variables"
+    ' The hotkeys' slider positions, stepped in fiftieths of the slider's range (frmTradeThrottle.3 KeyDown).
+    Private mfCurrentSliderLS As Single
+    Private mfCurrentSliderTotal As Single
+    Private mfCurrentSliderChoke As Single
 
 #End Region
 

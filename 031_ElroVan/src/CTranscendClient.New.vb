@@ -1,0 +1,14 @@
+''' <summary>The GXTrader client as the brokerage engine makes it (088 CBrokerManager).</summary>
+Partial Public Class CTranscendClient
+    Public Sub New(ByVal oDataManager As ZenveLor.IDataManager, ByVal oAnalyzeManager As ZenveLor.IAnalyzeManager, ByVal oOTUtility As ZenveLor.IOTUtility,
+                   ByVal oSWLiveTradeServer As SyvaNo.CSWLiveTradeServerAPI, ByVal oNotifyManager As SyvaNo.CNotificationManager, ByVal oBrokerageDB As dao.Database,
+                   ByVal oThreadSynch As VelnoMex.frmThreadSynch)
+        moDataManager = oDataManager
+        moAnalyzeManager = oAnalyzeManager
+        moOTUtility = oOTUtility
+        moSWLiveTradeServer = oSWLiveTradeServer
+        moNotifyManager = oNotifyManager
+        moBrokerageDB = oBrokerageDB
+        moThreadSynch = oThreadSynch
+    End Sub
+End Class
