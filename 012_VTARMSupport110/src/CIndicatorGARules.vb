@@ -10,6 +10,14 @@ Public Class CIndicatorGARules
 
    Private moGABlock As CBlockGASignals
 
+   Public Sub New()
+      InitializeDescription("GA Rules", "GA Rules", "The long and short signals of a trained GA Signals block of a strategy.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+      InitializeParameters(2, New String() {"GA Signals ID", "Strategy"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeString}, New Single() {0, 0})
+      InitializeParametersString(1, New Integer() {1}, New String() {""})
+      InitializeDisplaySettings(2, New String() {"Long", "Short"})
+   End Sub
+
    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
       Const FUNC_NAME As String = "ValidParameters"
 

@@ -11,6 +11,14 @@ Public Class CIndicatorGAValue
 
    Private moGABlock As CBlockGASignals
 
+   Public Sub New()
+      InitializeDescription("GA Value", "GA Value", "A statistic of the rules of a trained GA Signals block of a strategy, long and short.")
+      InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+      InitializeParameters(4, New String() {"Statistic", "Calculation", "GA Signals ID", "Strategy"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeString}, New Single() {0, 0, 0, 0})
+      InitializeParametersString(1, New Integer() {3}, New String() {""})
+      InitializeDisplaySettings(2, New String() {"Long", "Short"})
+   End Sub
+
    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
       Const FUNC_NAME As String = "ValidParameters"
 

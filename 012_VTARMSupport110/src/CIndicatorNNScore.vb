@@ -18,6 +18,18 @@ Public Class CIndicatorNNScore
 
     Private moNNBlock As CBlockScoring
 
+    ''' <summary>
+    ''' ValidParameters reads the strategy name from string slot 1 and InitNNBlock from parameter
+    ''' 1: the string slots stand one for each parameter.
+    ''' </summary>
+    Public Sub New()
+        InitializeDescription("NN Score", "NN Score", "The long and short scores of a trained NN Score block of a strategy.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeParameters(2, New String() {"NN Score ID", "Strategy"}, New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeString}, New Single() {0, 0})
+        InitializeParametersString(2, New Integer() {0, 1}, New String() {"", ""})
+        InitializeDisplaySettings(2, New String() {"Long", "Short"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sNSErrorDescription As String = String.Empty
 

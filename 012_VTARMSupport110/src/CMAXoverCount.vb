@@ -8,6 +8,13 @@ Public Class CMAXoverCount
 
     Public Const FLT_FLOOR As Single = -3.4028235E+38F
 
+    Public Sub New()
+        InitializeDescription("MA Crossover Count", "MAXoverCount", "How often the close crossed its exponential moving average over the lookback, scaled by periods / lookback.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(2, New String() {"Periods", "Lookback"}, New enuParamType() {enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod}, New Single() {10, 20})
+        InitializeDisplaySettings(1, New String() {"Crossover Count"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Const sSOURCE_FILE As String = "CMAXoverCount.vb"
 

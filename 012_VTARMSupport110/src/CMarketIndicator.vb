@@ -7,6 +7,12 @@ Imports ZenveLor
 Public Class CMarketIndicator
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Market Timing Indicator", "MTI", "Scores each bar from 0 to 100 from eight price inputs through a fuzzy-logic consensus matrix.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeOscillator)
+        InitializeDisplaySettings(1, New String() {"Market Timing"})
+    End Sub
+
     ' Params:
     '  0 = Scale
     '  1 = Type? (provisional eval)

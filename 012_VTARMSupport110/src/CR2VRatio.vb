@@ -4,6 +4,13 @@ Imports ZenveLor
 Public Class CR2VRatio
     Inherits CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("R2V Ratio", "R2V", "The R2V ratio of the bars over the periods.")
+        InitializeIndicator(enuIndicatorType.enuIndicatorTypeZeroBased)
+        InitializeParameters(1, New String() {"Periods"}, New enuParamType() {enuParamType.enuParamTypePeriod}, New Single() {14})
+        InitializeDisplaySettings(1, New String() {"R2V Ratio"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
         Const sSOURCE_FILE As String = "CR2VRatio.vb"

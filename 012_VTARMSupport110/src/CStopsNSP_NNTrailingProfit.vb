@@ -12,6 +12,13 @@ Imports VelnoMex
 ''' </summary>
 Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
 
+    Public Sub New()
+        InitializeDescription("NN Trailing Profit Stop", "NN Trailing Profit", "Once price reaches the threshold past the entry bar, trails the stop behind the lows (long) or highs (short), the distance blended by the advisor score.")
+        InitializeParameters(5, New String() {"Threshold", "Stop", "ATR Period", "Maximum Bars", "Advisor Limit"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypeFloat}, New Single() {2, 1, 14, 0, 1})
+        InitializeDisplaySettings(2, New String() {"Trailing Stop", "Initial Stop"})
+        InitializeStop(False, True, enuPriceUnit.enuPriceUnitPoints, True, True, True, INSStops.enuEntryCalcOptions.enuEntry, True)
+    End Sub
+
     '*------------------------------------------------------------------------------
     '* CStopsNSP_NNTrailingProfit.Summary [
     '*------------------------------------------------------------------------------
@@ -26,13 +33,13 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
                 ' The wording follows mnUnit; the numbers are shown exactly as stored, with no
                 ' unit conversion.
                 Select Case mnUnit
-                    Case enuPriceUnit.KD__Price
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & " points, and a stop of " & mafParamValue(1).ToString & " points."
-                    Case enuPriceUnit.PERCENT
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & " percent, and a stop of " & mafParamValue(1).ToString & " percent."
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & " ATR, and a stop of " & mafParamValue(1).ToString & " ATR."
-                    Case enuPriceUnit.PIP
+                    Case enuPriceUnit.enuPriceUnitPip
                         sSummary = "Trailing Profit Stop with a threshold of " & mafParamValue(0).ToString & " PIP, and a stop of " & mafParamValue(1).ToString & " PIP."
                 End Select
 
@@ -139,7 +146,7 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
                         ' A long exits when the low (or close) touches or crosses the level.
                         If (afStop(lRec) <= tExitInfo.fCurrentLossLevel) Then
                             tExitInfo.nExitBar = lRec
-                            tExitInfo.nSigExit = enuStops.AtrailingFirmLoss
+                            tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                             Exit Sub
                         End If
                     Else
@@ -181,7 +188,7 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
                         ' A short exits when the high (or close) touches or crosses the level.
                         If (afLoss(lRec) >= tExitInfo.fCurrentLossLevel) Then
                             tExitInfo.nExitBar = lRec
-                            tExitInfo.nSigExit = enuStops.AtrailingFirmLoss
+                            tExitInfo.nSigExit = enuStops.enuStopProfitTrail
                             Exit Sub
                         End If
                     Else
@@ -268,7 +275,7 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
             '* Adjust parameter
             '*------------------------------------------------------
             Select Case mnUnit
-                Case enuPriceUnit.ATR
+                Case enuPriceUnit.enuPriceUnitATR
                     Dim JTATR As Single = oDP.ATREx(lEntryRec, CInt(mafParamValue(2)))
 
                     ' An ATR outside (0, 1E+38) leaves parameter 1 unchanged.
@@ -276,12 +283,12 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
                         mafParamValue(1) = fToolCushion / JTATR
                     End If
 
-                Case enuPriceUnit.PERCENT
+                Case enuPriceUnit.enuPriceUnitPercent
 
                     ' Example: cushion 2 with entry 50 gives 4 percent.
                     mafParamValue(1) = 100 * fToolCushion / fEntryValue
-                Case enuPriceUnit.PIP
-                    If oDP.SymbolType = enuSymbolType.Forex Then
+                Case enuPriceUnit.enuPriceUnitPip
+                    If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                         ' Only Forex symbols are divided by the pip size; other symbols keep the
                         ' raw price distance.
                         mafParamValue(1) = fToolCushion / CSng(oDP.ProfitData.Pip)
@@ -363,7 +370,7 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
             fValue = Math.Max(fValue, 0)
         End If
 
-        If mnUnit = enuPriceUnit.ATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             Dim fAtr As Single = oDP.ATREx(lEntryRec, CInt(mafParamValue(2)))
             If fAtr > -1.0E+38 And fAtr < 1.0E+38 And fAtr > 0 Then
                 fStop = fValue * fAtr
@@ -371,10 +378,10 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
                 ' An unusable ATR falls back to 1% of fEntryValue.
                 fStop = fEntryValue * 0.01F
             End If
-        ElseIf mnUnit = enuPriceUnit.PERCENT Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPercent Then
             ' Example: fEntryValue 200 with fValue 1.5 gives 3.
             fStop = fEntryValue * fValue / 100
-        ElseIf mnUnit = enuPriceUnit.PIP And oDP.SymbolType = enuSymbolType.Forex Then
+        ElseIf mnUnit = enuPriceUnit.enuPriceUnitPip And oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
             fStop = fValue * CSng(oDP.ProfitData.Pip)
         Else
             ' POINT units, and PIP on a non-Forex symbol, are already price distances.

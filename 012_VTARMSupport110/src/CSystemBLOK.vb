@@ -8,6 +8,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemBLOK : Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Long Body", "BLOK", "Long on a rising bar whose body is at least the fraction of its range and larger than the average body, short on such a falling bar.")
+        InitializeSystem(enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Body Fraction", "Average Periods"}, New enuParamType() {enuParamType.enuParamTypeFloat, enuParamType.enuParamTypePeriod}, New Single() {0.8F, 14})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const THIS_PROC As String = "BLOK.WarmupPeriod"
         Dim sError As String = String.Empty
@@ -105,10 +111,10 @@ Public Class CSystemBLOK : Inherits CSystemBase
                 ' With parameter 0 = 0.8 the body needs at least 1.76, and it must also exceed the
                 ' average body.
                 If (afClose(lRec) - afOpen(lRec) >= fBodySize * (afHigh(lRec) - afLow(lRec))) And (afClose(lRec) - afOpen(lRec) > afBodySize(lRec)) Then
-                    oSignals.AddSignal(enuSignals.BuySetup, lRec)
+                    oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
                 ElseIf (afOpen(lRec) - afClose(lRec) >= fBodySize * (afHigh(lRec) - afLow(lRec))) And _
                  (afOpen(lRec) - afClose(lRec) > afBodySize(lRec)) Then
-                    oSignals.AddSignal(enuSignals.SellSetup, lRec)
+                    oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
                 End If
             End If
         Next lRec

@@ -7,6 +7,12 @@ Imports ZenveLor
 ''' </summary>
 Public Class CSystemFRL : Inherits CSystemBase
 
+    Public Sub New()
+        InitializeDescription("FRL", "FRL", "A long signal on every bar.")
+        InitializeSystem(enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(0, New String() {}, New enuParamType() {}, New Single() {})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Const THIS_PROC As String = "FRL.WarmupPeriod"
         Dim sError As String = String.Empty
@@ -76,7 +82,7 @@ Public Class CSystemFRL : Inherits CSystemBase
 
         For lRec = nStartRec To nEndRec
             ' One BuySetup per bar, from nStartRec to nEndRec inclusive.
-            oSignals.AddSignal(enuSignals.BuySetup, lRec)
+            oSignals.AddSignal(enuSignals.enuSignalsLong, lRec)
         Next lRec
 
         If bPlot Then oPlot.PlotFullSignals(oSignals, Nothing, Nothing)

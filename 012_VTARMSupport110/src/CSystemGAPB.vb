@@ -11,6 +11,16 @@ Public Class CSystemGAPB
     Inherits ZenveLor.CSystemBase
 
     ''' <summary>
+    ''' QuareRo's Gap Breakout holds the short name GAPB, and the loader registers systems by short
+    ''' name: this one goes under the library's.
+    ''' </summary>
+    Public Sub New()
+        InitializeDescription("ARM Gap Breakout", "ARMGAPB", "Short when price opens a gap down of between the minimum and maximum ATR multiples and keeps falling, long on such a gap up.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassTrend)
+        InitializeParameters(3, New String() {"Minimum Gap", "Maximum Gap", "ATR Periods"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypePeriod}, New Single() {0.5F, 3, 14})
+    End Sub
+
+    ''' <summary>
     ''' The warm-up is the largest ATR period allowed for parameter 2. If an error is caught here,
     ''' the function returns 0.
     ''' </summary>
@@ -116,7 +126,7 @@ Public Class CSystemGAPB
                         (fOpen(nRec - 2) <= fLow(nRec - 3) - fMaxGap * oDP.ATREx(nRec, nPeriod))) Then
 
                 '   bearish signal:
-                oSignals.AddSignal(ZenveLor.enuSignals.Bearish, nRec)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, nRec)
 
             ElseIf (fOpen(nRec) >= fHigh(nRec - 1) + fMinGap * oDP.ATREx(nRec, nPeriod) And _
                                 fClose(nRec) > fOpen(nRec) And _
@@ -132,7 +142,7 @@ Public Class CSystemGAPB
                                 (fOpen(nRec - 2) >= fHigh(nRec - 3) + fMaxGap * oDP.ATREx(nRec, nPeriod))) Then
 
                 '   bullish signal:
-                oSignals.AddSignal(ZenveLor.enuSignals.Bullish, nRec)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nRec)
             End If
         Next nRec
 

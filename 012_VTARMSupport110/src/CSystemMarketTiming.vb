@@ -7,6 +7,13 @@ Imports System.Runtime.InteropServices
 Public Class CSystemMarketTiming
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Market Timing", "MKTT", "Short when the Market Timing Indicator turns down from above its upper band, long when it turns up from below its lower band.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassOscillator)
+        InitializeParameters(2, New String() {"Periods", "Bandwidth"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeFloat}, New Single() {20, 2})
+        InitializeDisplaySettings(4, New String() {"Market Timing", "SMA", "Upper Band", "Lower Band"})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
 
@@ -162,23 +169,23 @@ Public Class CSystemMarketTiming
             If fClose(lRecNum - 1) > fTopLine(lRecNum) And _
                     fClose(lRecNum) < fClose(lRecNum - 1) Then
                 '...close turns down from above the top band - bearish
-                oSignals.AddSignal(ZenveLor.enuSignals.Bearish, lRecNum)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, lRecNum)
                 ' The prior close is compared with this bar's band. Plot marks sit at the close in
                 ' the full-scale zone and are added in signal runs too, not only when plotting.
                 oSignals.AddSignalToPlot( _
-                    ZenveLor.enuSignals.Bearish, _
+                    ZenveLor.enuSignals.enuSignalsShort, _
                     lRecNum, _
                     fClose(lRecNum), _
-                    ZenveLor.enuPCDChartZone.FULLSCALE)
+                    ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             ElseIf fClose(lRecNum - 1) < fBottomLine(lRecNum) And _
                     fClose(lRecNum) > fClose(lRecNum - 1) Then
                 '...close turns up from below the bottom band - bullish
-                oSignals.AddSignal(ZenveLor.enuSignals.Bullish, lRecNum)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, lRecNum)
                 oSignals.AddSignalToPlot( _
-                    ZenveLor.enuSignals.Bullish, _
+                    ZenveLor.enuSignals.enuSignalsLong, _
                     lRecNum, _
                     fClose(lRecNum), _
-                    ZenveLor.enuPCDChartZone.FULLSCALE)
+                    ZenveLor.enuPCDChartZone.enuChartZonePricePlot)
             Else
                 '...no signal
             End If

@@ -7,6 +7,12 @@ Imports System.Runtime.InteropServices
 Public Class CSystemWIKS
     Inherits ZenveLor.CSystemBase
 
+    Public Sub New()
+        InitializeDescription("Wicks", "WIKS", "Long on a bar with a long lower wick closing near its high, short on a bar with a long upper wick closing near its low.")
+        InitializeSystem(ZenveLor.enuSystemClass.enuSystemClassPattern)
+        InitializeParameters(2, New String() {"Wick Factor", "Body Factor"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeFloat, ZenveLor.enuParamType.enuParamTypeFloat}, New Single() {2, 0.1F})
+    End Sub
+
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
 
@@ -109,7 +115,7 @@ Public Class CSystemWIKS
                 ' against its close-to-high distance instead of the body. Example: open 10, close
                 ' 11, low 8, high 11.2, fWick 2, fBody 0.1. The wick is 2 >= 1 x 2, and 0.2 <= 3.2
                 ' x 0.1 = 0.32, so the bar is bullish.
-                oSignals.AddSignal(ZenveLor.enuSignals.Bullish, nRec)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsLong, nRec)
             ElseIf _
                 ((fClose(nRec) < fOpen(nRec)) And _
                     (fHigh(nRec) - fOpen(nRec)) >= ((fOpen(nRec) - fClose(nRec)) * fWick) And _
@@ -124,7 +130,7 @@ Public Class CSystemWIKS
                 ' Mirror of the bullish test: a long upper wick and a close near the low. Bullish
                 ' is tested first, so it wins when both hold. A bar with high equal to low fails
                 ' every clause here and above, so it gets no signal.
-                oSignals.AddSignal(ZenveLor.enuSignals.Bearish, nRec)
+                oSignals.AddSignal(ZenveLor.enuSignals.enuSignalsShort, nRec)
             End If
         Next nRec
 

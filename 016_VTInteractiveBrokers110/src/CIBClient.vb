@@ -58,7 +58,7 @@ Public Class CIBClient
 
     Private Declare Function ShowWindow Lib "user32" (ByVal hwnd As Integer, ByVal nCmdShow As Integer) As Integer
     Private Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal sClassName As String, ByVal sWindowName As String) As Integer
+    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<MarshalAs(UnmanagedType.LPStr)> ByVal sClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal sWindowName As String) As Integer
 
     Private Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hwnd As Integer, ByRef lpdwProcessId As Integer) As Integer
     Private Declare Function GetWindow Lib "user32" (ByVal hwnd As Integer, ByVal wCmd As Integer) As Integer
@@ -306,116 +306,116 @@ Public Class CIBClient
         ReDim lTempAccounts(0)
         lTempAccounts(0) = VU.COrderUtils.DefaultRoute
 
-        oAllowedActions = New VT.IOrder.enuOrderAction() {VT.IOrder.enuOrderAction.Buy, VT.IOrder.enuOrderAction.Sell, VT.IOrder.enuOrderAction.SellShort, VT.IOrder.enuOrderAction.BuyToCover}
+        oAllowedActions = New VT.IOrder.enuOrderAction() {VT.IOrder.enuOrderAction.enuBuy, VT.IOrder.enuOrderAction.enuSell, VT.IOrder.enuOrderAction.enuSellShort, VT.IOrder.enuOrderAction.enuCover}
 
         '  Market on close orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Index, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Futures, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.IndexFutures, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Option, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Currency, VT.IOrder.enuOrderType.MarketOnClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.Day}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeIndex, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeOption, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeForex, VT.IOrder.enuOrderType.enuMarketClose, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuDay}, False)
 
         '  Market orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Futures, VT.IOrder.enuOrderType.Market, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Currency, VT.IOrder.enuOrderType.Market, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Option, VT.IOrder.enuOrderType.Market, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.Market, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuMarket, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeForex, VT.IOrder.enuOrderType.enuMarket, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeOption, VT.IOrder.enuOrderType.enuMarket, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuMarket, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
 
         '  Market to limit orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.MutualFund, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly, _
-             VT.IOrder.enuTimeInForce.ImmediateOrCancel}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly, _
-             VT.IOrder.enuTimeInForce.ImmediateOrCancel}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Index, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly, _
-             VT.IOrder.enuTimeInForce.ImmediateOrCancel}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Futures, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.IndexFutures, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Currency, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Option, VT.IOrder.enuOrderType.MarketToLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFund, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus, _
+             VT.IOrder.enuTimeInForce.enuIOC}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus, _
+             VT.IOrder.enuTimeInForce.enuIOC}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeIndex, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus, _
+             VT.IOrder.enuTimeInForce.enuIOC}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeForex, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeOption, VT.IOrder.enuOrderType.enuMarketToLimit, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay}, True)
 
         '  Stop limit orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.StopLimit, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.ImmediateOrCancel}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Index, VT.IOrder.enuOrderType.StopLimit, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.ImmediateOrCancel}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuStopLimit, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuIOC}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeIndex, VT.IOrder.enuOrderType.enuStopLimit, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuIOC}, False)
 
         '  Stop orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.Stop, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.GoodTillCancelled}, False)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Index, VT.IOrder.enuOrderType.Stop, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.GoodTillCancelled}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuStopMarket, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuGTC}, False)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeIndex, VT.IOrder.enuOrderType.enuStopMarket, oAllowedActions, lTempAccounts, {VT.IOrder.enuTimeInForce.enuGTC}, False)
 
         '  Trailing stop orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Futures, VT.IOrder.enuOrderType.TrailingStop, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Currency, VT.IOrder.enuOrderType.TrailingStop, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Option, VT.IOrder.enuOrderType.TrailingStop, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.TrailingStop, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuTrailingStop, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeForex, VT.IOrder.enuOrderType.enuTrailingStop, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeOption, VT.IOrder.enuOrderType.enuTrailingStop, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuTrailingStop, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
 
         '  Trailing stop limit orders.
         '
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Futures, VT.IOrder.enuOrderType.TrailingStopLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Currency, VT.IOrder.enuOrderType.TrailingStopLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Option, VT.IOrder.enuOrderType.TrailingStopLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
-        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.Stock, VT.IOrder.enuOrderType.TrailingStopLimit, oAllowedActions, lTempAccounts, _
-            {VT.IOrder.enuTimeInForce.GoodTillCancelled, _
-             VT.IOrder.enuTimeInForce.Day, _
-             VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeFuture, VT.IOrder.enuOrderType.enuLimitTrail, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeForex, VT.IOrder.enuOrderType.enuLimitTrail, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeOption, VT.IOrder.enuOrderType.enuLimitTrail, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
+        oOrderSupport.AddOrderTypeSupport(VT.enuSymbolType.enuSymbolTypeStock, VT.IOrder.enuOrderType.enuLimitTrail, oAllowedActions, lTempAccounts, _
+            {VT.IOrder.enuTimeInForce.enuGTC, _
+             VT.IOrder.enuTimeInForce.enuDay, _
+             VT.IOrder.enuTimeInForce.enuDayPlus}, True)
 
         ' mcolRoutes is Nothing unless connected, so this must be called while a connection is up.
         oOrderSupport.DefaultRoute = mcolRoutes.DefaultRoute.Name
@@ -442,7 +442,7 @@ Public Class CIBClient
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
             ' Only orders whose event is at or below Revised in enumeration order are cancelled.
             ' The first failure stops the loop and leaves its message in sError.
-            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.Revised Then
+            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.enuOrderReplacePlaced Then
                 bSuccess = bSuccess And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bSuccess Then Return False
             End If
@@ -466,7 +466,7 @@ Public Class CIBClient
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry)
             ' Same rule as the exchange-specific overload, but matching on account, symbol and
             ' country only.
-            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.Revised Then
+            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.enuOrderReplacePlaced Then
                 bSuccess = bSuccess And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bSuccess Then Return False
             End If
@@ -492,7 +492,7 @@ Public Class CIBClient
         ' Matches every open order on the underlyer, including its options, using the same event
         ' rule and stop-on-failure.
         For Each oOrder In mcolOpenOrders.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.Revised Then
+            If oOrder.OrderEvent <= VT.IOrder.enuOrderEvent.enuOrderReplacePlaced Then
                 bSuccess = bSuccess And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bSuccess Then Return False
             End If
@@ -534,14 +534,14 @@ Public Class CIBClient
         If Not mcolOpenOrders.ContainsOrder(sOrderNumber) Then
             sError = VT.TL("The given order number '%1' does not exist!", sOrderNumber)
             VBU.CLogUtils.LogIt(String.Format("Interactive Brokers order cancellation failed (Order Number: {0}, Reason: {1}).", _
-                                sOrderNumber, sError), VBU.CLogUtils.enuLogFrequency.Optional)
+                                sOrderNumber, sError), VBU.CLogUtils.enuLogFrequency.enuNormal)
             Return False
         End If
 
         oOrder = mcolOpenOrders.Order(sOrderNumber)
 
         VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers cancelling order (Order Number: {2}).", _
-                            oOrder.Symbol, oOrder.Exchange, sOrderNumber), VBU.CLogUtils.enuLogFrequency.Optional)
+                            oOrder.Symbol, oOrder.Exchange, sOrderNumber), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
         ' The request is sent before the wait, so a timeout does not withdraw it. The order may
         ' still be cancelled afterwards and then drop out of the collection.
@@ -555,11 +555,11 @@ Public Class CIBClient
 
         If bCancelled Then
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers order cancelled (Order Number: {2}).", _
-                                oOrder.Symbol, oOrder.Exchange, sOrderNumber), VBU.CLogUtils.enuLogFrequency.Optional)
+                                oOrder.Symbol, oOrder.Exchange, sOrderNumber), VBU.CLogUtils.enuLogFrequency.enuNormal)
         Else
             sError = VT.TL("Attempting to cancel order#: '%1' has timed out.  Please try again later.", sOrderNumber)
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers order cancellation failed (Order Number: {2}, Reason: {3})!", _
-                                oOrder.Symbol, oOrder.Exchange, sOrderNumber, sError), VBU.CLogUtils.enuLogFrequency.Optional)
+                                oOrder.Symbol, oOrder.Exchange, sOrderNumber, sError), VBU.CLogUtils.enuLogFrequency.enuNormal)
         End If
 
         Return bCancelled
@@ -602,7 +602,7 @@ Public Class CIBClient
             ' A failed cancel is only logged and closing goes ahead. The cancel message is kept in
             ' sCancelError, so sError is left untouched.
             VBU.CLogUtils.LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", _
-                                            sUnderlyer, sCancelError), VBU.CLogUtils.enuLogFrequency.Optional)
+                                            sUnderlyer, sCancelError), VBU.CLogUtils.enuLogFrequency.enuNormal)
         End If
 
         '  Get entire position to be closed.
@@ -633,7 +633,7 @@ Public Class CIBClient
                             ' manager, the manager is dropped too.
                             If oSubPosition.CloseableQuantity = 0 OrElse oSubPosition.AggregateQuantity = 0 Then
                                 oPositionManager.RemovePosition(oSubPosition)
-                                moNotifyManager.NotifyPositionEvent(Name, VBU.CNotificationManager.enuPositionEvent.PositionRemoved, oSubPosition)
+                                moNotifyManager.NotifyPositionEvent(Name, VBU.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
                                 If oPositionManager.NumPositions = 0 Then
                                     mcolOpenPositions.RemovePosition(oPositionManager)
                                 End If
@@ -649,8 +649,8 @@ Public Class CIBClient
                                         .sSymbol = oSubPosition.UnderlyerSymbol
                                         .nPeriodicity = oSubPosition.Periodicity
                                         .nCompression = oSubPosition.Compression
-                                        .nOrderType = VT.IOrder.enuOrderType.MarketToLimit
-                                        .nOrderTIF = VT.IOrder.enuTimeInForce.Day
+                                        .nOrderType = VT.IOrder.enuOrderType.enuMarketToLimit
+                                        .nOrderTIF = VT.IOrder.enuTimeInForce.enuDay
                                         .sOrderRoute = VU.COrderUtils.DefaultRoute
                                         .fQuantity = 1
                                     End With
@@ -672,9 +672,9 @@ Public Class CIBClient
                                 ' one is short and is bought to cover. The absolute value is the
                                 ' leg size.
                                 If oSubPosition.CloseableQuantity > 0 Then
-                                    oPlaceOrderDetails.anMultiLegOrderActions(nNumLegs) = VT.IOrder.enuOrderAction.Sell
+                                    oPlaceOrderDetails.anMultiLegOrderActions(nNumLegs) = VT.IOrder.enuOrderAction.enuSell
                                 Else
-                                    oPlaceOrderDetails.anMultiLegOrderActions(nNumLegs) = VT.IOrder.enuOrderAction.BuyToCover
+                                    oPlaceOrderDetails.anMultiLegOrderActions(nNumLegs) = VT.IOrder.enuOrderAction.enuCover
                                 End If
                                 oPlaceOrderDetails.afMultiLegQuantities(nNumLegs) = Math.Abs(oSubPosition.CloseableQuantity)
 
@@ -722,7 +722,7 @@ Public Class CIBClient
         Return True
     End Function
 
-    Public Function CloseSubPosition(ByVal oSubPosition As VT.IPosition, ByRef sError As String) As Boolean
+    Public Function CloseSubPosition(ByVal oSubPosition As VT.IPosition, ByRef sError As String) As Boolean Implements VT.IBrokerClient.CloseSubPosition
 
         Dim oPlaceOrderDetails As VT.CTypePlaceOrderDetails
         Dim sPlaceOrderResponse As String
@@ -764,7 +764,7 @@ Public Class CIBClient
                     '  Position already closed, force close it internally.
                     '
                     oPositionManager.RemovePosition(oSubPosition)
-                    moNotifyManager.NotifyPositionEvent(Name, VBU.CNotificationManager.enuPositionEvent.PositionRemoved, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Name, VBU.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
                     If oPositionManager.NumPositions = 0 Then
                         mcolOpenPositions.RemovePosition(oPositionManager)
                     End If
@@ -783,12 +783,12 @@ Public Class CIBClient
                         .nCompression = oSubPosition.Compression
                         .OptionContract = oSubPosition.OptionContract
                         If oSubPosition.CloseableQuantity > 0 Then
-                            .nOrderAction = VT.IOrder.enuOrderAction.Sell
+                            .nOrderAction = VT.IOrder.enuOrderAction.enuSell
                         Else
-                            .nOrderAction = VT.IOrder.enuOrderAction.BuyToCover
+                            .nOrderAction = VT.IOrder.enuOrderAction.enuCover
                         End If
-                        .nOrderType = VT.IOrder.enuOrderType.MarketToLimit
-                        .nOrderTIF = VT.IOrder.enuTimeInForce.Day
+                        .nOrderType = VT.IOrder.enuOrderType.enuMarketToLimit
+                        .nOrderTIF = VT.IOrder.enuTimeInForce.enuDay
                         .sOrderRoute = VU.COrderUtils.DefaultRoute
                         .fQuantity = Math.Abs(oSubPosition.CloseableQuantity)
                     End With
@@ -969,7 +969,7 @@ Public Class CIBClient
         Return False
     End Function
 
-    Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean
+    Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements VT.IBrokerClient.DeleteAccount
 
         Dim sErrorStackTrace As String = String.Empty
 
@@ -986,7 +986,7 @@ Public Class CIBClient
         End Try
     End Function
 
-    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements VT.IBrokerClient.DeleteAllAccounts
 
         Dim sErrorStackTrace As String = String.Empty
 
@@ -1032,14 +1032,14 @@ Public Class CIBClient
         If Not oSym Is Nothing Then
 
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers Place Order (Order Type: {2}).", _
-                                oSym.Symbol, oSym.Exchange, VU.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), VBU.CLogUtils.enuLogFrequency.Optional)
+                                oSym.Symbol, oSym.Exchange, VU.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
             '  Currently only supporting stock, futures and currency symbol
             '  trading through this interface.
             '
-            If oSym.SymbolType <> VT.enuSymbolType.Stock AndAlso _
-               oSym.SymbolType <> VT.enuSymbolType.Futures AndAlso _
-               oSym.SymbolType <> VT.enuSymbolType.Currency _
+            If oSym.SymbolType <> VT.enuSymbolType.enuSymbolTypeStock AndAlso _
+               oSym.SymbolType <> VT.enuSymbolType.enuSymbolTypeFuture AndAlso _
+               oSym.SymbolType <> VT.enuSymbolType.enuSymbolTypeForex _
             Then
                 ' oSym is the underlyer. An order carrying an OptionContract therefore passes this
                 ' check when its underlyer is a stock, future or currency.
@@ -1074,7 +1074,7 @@ Public Class CIBClient
                 oOTOrder.OrderDate = Now
                 oOTOrder.Token = oOTOrder.OrderNumber
                 oOTOrder.OrderAction = oOrderDetails.nOrderAction
-                oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.Confirmed
+                oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderAcknowleged
                 oOTOrder.OrderType = oOrderDetails.nOrderType
                 oOTOrder.TimeInForce = oOrderDetails.nOrderTIF
                 oOTOrder.AccountName = oOrderDetails.sAccountName
@@ -1087,7 +1087,7 @@ Public Class CIBClient
                     oOTOrder.Symbol = oOrderDetails.OptionContract.Symbol
                     oOTOrder.Country = oSym.Country
                     oOTOrder.Exchange = oSym.Exchange
-                    oOTOrder.SymbolType = VT.enuSymbolType.Option
+                    oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeOption
                     oOTOrder.OptionContract = oOrderDetails.OptionContract
 
                 Else
@@ -1169,11 +1169,11 @@ Public Class CIBClient
                     ' Symbol types not listed here leave Route unset. Futures take the route
                     ' stored with the symbol rather than a fixed IB route.
                     Select Case oOTOrder.SymbolType
-                        Case VT.enuSymbolType.Stock, VT.enuSymbolType.Option
+                        Case VT.enuSymbolType.enuSymbolTypeStock, VT.enuSymbolType.enuSymbolTypeOption
                             oOTOrder.Route = CIBUtils.DefaultStocksRoute
-                        Case VT.enuSymbolType.Futures
+                        Case VT.enuSymbolType.enuSymbolTypeFuture
                             oOTOrder.Route = oSym.BrokerRoute
-                        Case VT.enuSymbolType.Currency
+                        Case VT.enuSymbolType.enuSymbolTypeForex
                             oOTOrder.Route = CIBUtils.DefaultForexRoute
                     End Select
                 Else
@@ -1252,7 +1252,7 @@ Public Class CIBClient
 
                     ' Leg direction travels in each leg's action, so the combo itself is always
                     ' sent as a buy.
-                    oOrder.m_action = CIBUtils.DalrizaOrderActionToIB(VT.IOrder.enuOrderAction.Buy)
+                    oOrder.m_action = CIBUtils.DalrizaOrderActionToIB(VT.IOrder.enuOrderAction.enuBuy)
                 Else
 
                     oContract = CreateIBContract(oSym.Symbol, _
@@ -1293,7 +1293,7 @@ Public Class CIBClient
                 oOrder.m_allOrNone = oOrderDetails.bAllOrNone
                 ' Outside-hours trading is requested only for futures. For other types this time
                 ' in force is still sent, but m_outsideRth stays False.
-                If oOrderDetails.nOrderTIF = VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly And (oOTOrder.SymbolType = VT.enuSymbolType.Futures) Then
+                If oOrderDetails.nOrderTIF = VT.IOrder.enuTimeInForce.enuDayPlus And (oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeFuture) Then
                     oOrder.m_outsideRth = True
                 Else
                     oOrder.m_outsideRth = False
@@ -1340,14 +1340,14 @@ Public Class CIBClient
         oContract = New com.ib.client.Contract()
         oContract.m_symbol = IBSymbol(sUnderlyerSymbol, sCountry, sExchange, nUnderlyerSymbolType, sIBSymbolBase)
 
-        If nSymbolType = VT.enuSymbolType.Futures Then
+        If nSymbolType = VT.enuSymbolType.enuSymbolTypeFuture Then
             ' Removing the root returned in sIBSymbolBase leaves the rest of the vendor symbol as
             ' the expiry. For stocks IBSymbol never sets sIBSymbolBase.
             oContract.m_expiry = Replace(oContract.m_symbol, sIBSymbolBase, "", , , CompareMethod.Text)
             oContract.m_symbol = sIBSymbolBase
         End If
 
-        If nSymbolType = VT.enuSymbolType.Option Then
+        If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
             ' The expiry is sent as year, two-digit month and two-digit day.
             oContract.m_expiry = VU.NumericToUS(oOptionContract.ExpirationDate.Year) & oOptionContract.ExpirationDate.Month.ToString("D2") & oOptionContract.ExpirationDate.Day.ToString("D2")
             oContract.m_strike = oOptionContract.StrikePrice
@@ -1358,7 +1358,7 @@ Public Class CIBClient
             oContract.m_right = ""
         End If
 
-        If nSymbolType = VT.enuSymbolType.Currency Then
+        If nSymbolType = VT.enuSymbolType.enuSymbolTypeForex Then
             ' The character at index 3 is skipped, so the vendor symbol needs at least seven
             ' characters. 'AAA.BBB' gives symbol AAA and currency BBB.
             oContract.m_currency = oContract.m_symbol.Substring(4, 3)
@@ -1367,7 +1367,7 @@ Public Class CIBClient
             oContract.m_currency = CIBUtils.DefaultCurrency
         End If
 
-        If nSymbolType = VT.enuSymbolType.Stock Then
+        If nSymbolType = VT.enuSymbolType.enuSymbolTypeStock Then
             ' Only stocks get a primary exchange, taken from the value Connect stored.
             oContract.m_primaryExch = CIBUtils.PrimaryExchange
         Else
@@ -1406,12 +1406,12 @@ Public Class CIBClient
         '  This is a kludgy bit to get around a defect in the
         '  IB API...
 
-        If oOTOrder.SymbolType = VT.enuSymbolType.Futures Then
+        If oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeFuture Then
             oContract.m_expiry = Replace(oContract.m_symbol, sIBSymbolBase, "", , , CompareMethod.Text)
             oContract.m_symbol = sIBSymbolBase
         End If
 
-        If oOTOrder.SymbolType = VT.enuSymbolType.Currency Then
+        If oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeForex Then
             ' A six-character vendor symbol such as 'AAABBB' gives symbol AAA and currency BBB.
             oContract.m_currency = oContract.m_symbol.Substring(3, 3)
             oContract.m_symbol = oContract.m_symbol.Substring(0, 3)
@@ -1419,7 +1419,7 @@ Public Class CIBClient
             oContract.m_currency = CIBUtils.DefaultCurrency
         End If
 
-        If oOTOrder.SymbolType = VT.enuSymbolType.Stock Then
+        If oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeStock Then
             oContract.m_primaryExch = CIBUtils.PrimaryExchange
         Else
             oContract.m_primaryExch = ""
@@ -1441,7 +1441,7 @@ Public Class CIBClient
         oOrder.m_totalQuantity = CInt(oOTOrder.Quantity)
         oOrder.m_auxPrice = oOrderDetails.dStopPrice
         oOrder.m_lmtPrice = oOrderDetails.dLimitPrice
-        If oOrderDetails.nOrderTIF = VT.IOrder.enuTimeInForce.OutsideRegularTradingHoursOnly And (oOTOrder.SymbolType = VT.enuSymbolType.Futures) Then
+        If oOrderDetails.nOrderTIF = VT.IOrder.enuTimeInForce.enuDayPlus And (oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeFuture) Then
             oOrder.m_outsideRth = True
         Else
             oOrder.m_outsideRth = False
@@ -1451,7 +1451,7 @@ Public Class CIBClient
         End If
 
         VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers replacing order (Order Type: {2}).", _
-                            oOTOrder.Symbol, oOTOrder.Exchange, VU.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), VBU.CLogUtils.enuLogFrequency.Optional)
+                            oOTOrder.Symbol, oOTOrder.Exchange, VU.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
         VT.goProcess.ProcessMajor = VT.TL("Replacing '%1' order for '%2'.", VU.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType), oOrderDetails.sSymbol)
 
@@ -1519,7 +1519,7 @@ Public Class CIBClient
 
     Private Function CIBClient_SupportedMode(ByVal nMode As VT.enuMode) As Boolean Implements VT.IBrokerClient.SupportedMode
 
-        Return ((nMode = VT.enuMode.Live) Or (nMode = VT.enuMode.Replay) Or (nMode = VT.enuMode.Demo))
+        Return ((nMode = VT.enuMode.REAL_MODE) Or (nMode = VT.enuMode.SIMULATION_MODE) Or (nMode = VT.enuMode.AUTO_MODE))
     End Function
 
     Private Sub CIBClient_AddOpenNotification(ByVal oNotification As VT.IOrderNotification) Implements VT.IBrokerClient.AddOpenNotification
@@ -1541,7 +1541,7 @@ Public Class CIBClient
         '
     End Sub
 
-    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As VT.enuPeriodicity, ByVal nCompression As Short)
+    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As VT.enuPeriodicity, ByVal nCompression As Short) Implements VT.IBrokerClient.ProcessEntirePortfolio
 
         Dim sErrorStackTrace As String = String.Empty
 
@@ -1577,7 +1577,7 @@ Public Class CIBClient
         ByRef sIBSymbolBase As String _
     ) As String
 
-        If nSymbolType = VT.enuSymbolType.Stock Then
+        If nSymbolType = VT.enuSymbolType.enuSymbolTypeStock Then
 
             ' Stocks go through the data server's IB mapping first and fall back to the symbol
             ' itself when that returns an empty string. Other types use the vendor translation,
@@ -1593,7 +1593,7 @@ Public Class CIBClient
         Return moVendorUtils.VendorSymbol(sSymbol, sCountry, sExchange, nSymbolType, CIBUtils.FuturesTranslationID, CIBUtils.IndexTranslationID, sIBSymbolBase)
     End Function
 
-    Public Sub UpdateEquityCurve(ByVal sAccountName As String)
+    Public Sub UpdateEquityCurve(ByVal sAccountName As String) Implements VT.IBrokerClient.UpdateEquityCurve
 
     End Sub
 
@@ -2188,7 +2188,7 @@ Public Class CIBClient
                     ConnectionClosed()
             End Select
 
-            VBU.CLogUtils.LogIt(String.Format("Interactive Brokers Message ID({0}) Received: '{1}'", nErrorCode, sErrorMsg), VBU.CLogUtils.enuLogFrequency.Optional)
+            VBU.CLogUtils.LogIt(String.Format("Interactive Brokers Message ID({0}) Received: '{1}'", nErrorCode, sErrorMsg), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
         Catch ex As Exception When VT.FilterNativeException(Marshal.GetExceptionPointers, sErrorStackTrace)
             VT.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorStackTrace, True)
@@ -2253,7 +2253,7 @@ Public Class CIBClient
 
                 '  Look for new orders originally submitted by TWS.
                 '
-                If nEvent <> VT.IOrder.enuOrderEvent.Executed Then
+                If nEvent <> VT.IOrder.enuOrderEvent.enuOrderExecuted Then
 
                     ' Orders not placed through this client, such as ones entered in TWS, are
                     ' adopted here unless already executed. A security type that
@@ -2262,33 +2262,33 @@ Public Class CIBClient
 
                     If nSymbolType = -1 Then Exit Sub
 
-                    If nSymbolType = VT.enuSymbolType.Option Then
+                    If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
                         ' Options are resolved through their underlyer, which is looked up as a
                         ' stock.
-                        nSecType = VT.enuSymbolType.Stock
+                        nSecType = VT.enuSymbolType.enuSymbolTypeStock
                     Else
                         nSecType = nSymbolType
                     End If
 
                     sSymbol = CIBUtils.GetOTSymbol(oContract.m_symbol, oContract.m_expiry, Country, nSecType, oContract.m_currency, moVendorUtils)
                     VBU.CLogUtils.LogIt(String.Format("{0}: Interactive Brokers OpenOrder event fired.", _
-                                        sSymbol), VBU.CLogUtils.enuLogFrequency.Optional)
+                                        sSymbol), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
                     moOTUtility.GetSymbolInfo(sSymbol, Country, oSymbol)
                     ' Futures get a second lookup by the contract's local symbol when the
                     ' converted symbol is unknown.
-                    If oSymbol Is Nothing AndAlso (nSecType = VT.enuSymbolType.Futures) Then
+                    If oSymbol Is Nothing AndAlso (nSecType = VT.enuSymbolType.enuSymbolTypeFuture) Then
                         moOTUtility.GetSymbolInfo(oContract.m_localSymbol, Country, oSymbol)
                     End If
 
                     If Not oSymbol Is Nothing Then
 
                         VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers OpenOrder event obtained symbol object.", _
-                                            oSymbol.Symbol, oSymbol.Exchange), VBU.CLogUtils.enuLogFrequency.Optional)
+                                            oSymbol.Symbol, oSymbol.Exchange), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
                         oOrder = New VBU.COrder
 
-                        If nSymbolType = VT.enuSymbolType.Option Then
+                        If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
                             bOptionCall = VU.TIIf(StrComp(oContract.m_right, "C", CompareMethod.Text) = 0, True, False)
                             ' TWS expiries must be in yyyyMMdd form; ParseExact throws on anything
                             ' else, which ends this order in the exception handler.
@@ -2310,7 +2310,7 @@ Public Class CIBClient
                             oOrder.Symbol = oOption.Symbol
                             oOrder.Country = oSymbol.Country
                             oOrder.Exchange = oSymbol.Exchange
-                            oOrder.SymbolType = VT.enuSymbolType.Option
+                            oOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeOption
                             oOrder.OptionContract = oOption
                         Else
                             oOrder.Symbol = oSymbol.Symbol
@@ -2392,7 +2392,7 @@ Public Class CIBClient
 
             mbOpenOrdersEnded = True
             VBU.CLogUtils.LogIt(String.Format("{0}: Interactive Brokers OpenOrderEnd event fired.", _
-                                mbOpenOrdersEnded), VBU.CLogUtils.enuLogFrequency.Optional)
+                                mbOpenOrdersEnded), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
         Catch ex As Exception When VT.FilterNativeException(Marshal.GetExceptionPointers, sErrorStackTrace)
             VT.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorStackTrace, True)
@@ -2435,20 +2435,20 @@ Public Class CIBClient
                 ' listeners from the final value, so a revision with a fill is reported as a fill.
                 Select Case oOTOrder.OrderEvent
 
-                    Case VT.IOrder.enuOrderEvent.Confirmed
+                    Case VT.IOrder.enuOrderEvent.enuOrderAcknowleged
 
                         '  Update position manager collections.
                         '
                         UpdatePositionOnLive(oOTOrder)
 
-                    Case VT.IOrder.enuOrderEvent.Revised
+                    Case VT.IOrder.enuOrderEvent.enuOrderReplacePlaced
                         '  Note: An order could be revised and partially filled at the same time.
 
                         If nFilled > 0 Then
                             ' A revised order with fills is treated as a fill at the last fill
                             ' price, and positions are not updated here.
                             oOTOrder.ExecutionPrice = dLastFillPrice
-                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.Filled
+                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderExecuting
                         Else
 
                             '  Update position manager collections.
@@ -2456,14 +2456,14 @@ Public Class CIBClient
                             UpdatePositionOnLive(oOTOrder)
                         End If
 
-                    Case VT.IOrder.enuOrderEvent.Cancelled
+                    Case VT.IOrder.enuOrderEvent.enuOrderCanceled
                         '  Note: An order could be cancelled and partially filled at the same time.
 
                         '  Order status shows order as canceled.
                         '
                         '  CANCELLED is a final state (with no subsequent PENDINGCANCEL in the pipeline).
 
-                        oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.Cancelled
+                        oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderCanceled
                         ' Removed before UpdatePositionOnCancel so the pending totals no longer
                         ' count it.
                         mcolOpenOrders.RemoveOrder(nOrderId.ToString)
@@ -2472,7 +2472,7 @@ Public Class CIBClient
                         '
                         UpdatePositionOnCancel(oOTOrder)
 
-                    Case VT.IOrder.enuOrderEvent.Executed
+                    Case VT.IOrder.enuOrderEvent.enuOrderExecuted
                         '  Order is now complete.  Remove it from the open
                         '  order collection and add it to the historical chain.
 
@@ -2481,7 +2481,7 @@ Public Class CIBClient
                             ' it is reported as a fill. QuantityRemaining changes only when
                             ' nFilled is positive, so a completion with no fills reported stays a
                             ' fill.
-                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.Executed
+                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderExecuted
                             oOTOrder.ExecutionDate = Now
                             If nFilled > 0 Then
                                 oOTOrder.ExecutionPrice = dAvgFillPrice
@@ -2495,28 +2495,28 @@ Public Class CIBClient
                             '
                             UpdatePositionOnExecution(oOTOrder)
                         Else
-                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.Filled
+                            oOTOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderExecuting
                         End If
 
                 End Select
 
                 Select Case oOTOrder.OrderEvent
-                    Case VT.IOrder.enuOrderEvent.Confirmed
-                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderConfirmation, oOTOrder)
+                    Case VT.IOrder.enuOrderEvent.enuOrderAcknowleged
+                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderAcknowledged, oOTOrder)
 
-                    Case VT.IOrder.enuOrderEvent.Revised
-                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderRevision, oOTOrder)
+                    Case VT.IOrder.enuOrderEvent.enuOrderReplacePlaced
+                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oOTOrder)
 
-                    Case VT.IOrder.enuOrderEvent.Cancelled
-                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderCancellation, oOTOrder)
+                    Case VT.IOrder.enuOrderEvent.enuOrderCanceled
+                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOTOrder)
                         VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers Order Cancelled (Order Number: {2}).", _
-                                            oOTOrder.Symbol, oOTOrder.Exchange, oOTOrder.OrderNumber), VBU.CLogUtils.enuLogFrequency.Optional)
+                                            oOTOrder.Symbol, oOTOrder.Exchange, oOTOrder.OrderNumber), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
-                    Case VT.IOrder.enuOrderEvent.Executed
-                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderExecution, oOTOrder)
+                    Case VT.IOrder.enuOrderEvent.enuOrderExecuted
+                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderExecuted, oOTOrder)
 
-                    Case VT.IOrder.enuOrderEvent.Filled
-                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderFill, oOTOrder)
+                    Case VT.IOrder.enuOrderEvent.enuOrderExecuting
+                        moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderExecuting, oOTOrder)
 
                 End Select
             End If
@@ -2577,7 +2577,7 @@ Public Class CIBClient
             ' is mnClientID.
             mbExecDetailsEnded = (nClientID = mnClientID)
             VBU.CLogUtils.LogIt(String.Format("{0}: Interactive Brokers ExecDetailsEnd event fired.", _
-                                mbExecDetailsEnded), VBU.CLogUtils.enuLogFrequency.Optional)
+                                mbExecDetailsEnded), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
         Catch ex As Exception When VT.FilterNativeException(Marshal.GetExceptionPointers, sErrorStackTrace)
             VT.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorStackTrace, True)
@@ -2663,10 +2663,10 @@ Public Class CIBClient
 
         ' Names starting with DU or DF, case-sensitive, are paper accounts; all others are live.
         If sAccountName.StartsWith("DU") OrElse sAccountName.StartsWith("DF") Then
-            Return VT.IAccount.enuAccountType.PaperLive
+            Return VT.IAccount.enuAccountType.enuPaperLive
         End If
 
-        Return VT.IAccount.enuAccountType.Live
+        Return VT.IAccount.enuAccountType.enuLive
     End Function
 
     Private Sub AccountDownloadEnd(ByVal sAccountName As String)
@@ -2682,7 +2682,7 @@ Public Class CIBClient
         Try
 
             VBU.CLogUtils.LogIt(String.Format("{0}: Interactive Brokers AccountDownloadEnd event fired.", _
-                                sAccountName), VBU.CLogUtils.enuLogFrequency.Optional)
+                                sAccountName), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
             ' With no accounts yet the end event is ignored, and the flag keeps its old value.
             If Not mcolAccounts Is Nothing AndAlso mcolAccounts.NumAccounts > 0 Then
@@ -2705,7 +2705,7 @@ Public Class CIBClient
                 Next
 
                 VBU.CLogUtils.LogIt(String.Format("{0}: Interactive Brokers AccountDownloadEnd event all acounts loaded.", _
-                                bAccountsEnded), VBU.CLogUtils.enuLogFrequency.Optional)
+                                bAccountsEnded), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
                 mbAccountsDownloadEnded = bAccountsEnded
             End If
@@ -2741,15 +2741,15 @@ Public Class CIBClient
 
 
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}, {2}: Interactive Brokers UpdatePortfolio event fired.", _
-                                oContract.m_symbol, sAccountName, nPosition), VBU.CLogUtils.enuLogFrequency.Optional)
+                                oContract.m_symbol, sAccountName, nPosition), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
             nSymbolType = CIBUtils.IBSymbolTypeToDalriza(oContract.m_secType)
 
             If nSymbolType = -1 Then Exit Sub
 
             ' Options are resolved through their underlyer, which is looked up as a stock.
-            If nSymbolType = VT.enuSymbolType.Option Then
-                nSecType = VT.enuSymbolType.Stock
+            If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
+                nSecType = VT.enuSymbolType.enuSymbolTypeStock
             Else
                 nSecType = nSymbolType
             End If
@@ -2765,19 +2765,19 @@ Public Class CIBClient
 
             sSymbol = CIBUtils.GetOTSymbol(oContract.m_symbol, oContract.m_expiry, Country, nSecType, oContract.m_currency, moVendorUtils)
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}, {2}: Interactive Brokers UpdatePortfolio event fired.", _
-                                sSymbol, sAccountName, nPosition), VBU.CLogUtils.enuLogFrequency.Optional)
+                                sSymbol, sAccountName, nPosition), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
             moOTUtility.GetSymbolInfo(sSymbol, Country, oSymbol)
             ' Futures get a second lookup by the contract's local symbol when the converted symbol
             ' is unknown.
-            If oSymbol Is Nothing AndAlso (nSecType = VT.enuSymbolType.Futures) Then
+            If oSymbol Is Nothing AndAlso (nSecType = VT.enuSymbolType.enuSymbolTypeFuture) Then
                 moOTUtility.GetSymbolInfo(oContract.m_localSymbol, Country, oSymbol)
             End If
 
             If Not oSymbol Is Nothing Then
 
                 VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers UpdatePortfolio event obtained symbol object.", _
-                                    oSymbol.Symbol, oSymbol.Exchange), VBU.CLogUtils.enuLogFrequency.Optional)
+                                    oSymbol.Symbol, oSymbol.Exchange), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
                 ' The text matches Double.MaxValue as ToString prints it. An update carrying that
                 ' market price is skipped before any position is touched.
@@ -2792,7 +2792,7 @@ Public Class CIBClient
                     mcolOpenPositions.AddPosition(oManager)
                 End If
 
-                If nSymbolType = VT.enuSymbolType.Option Then
+                If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
                     bOptionCall = VU.TIIf(StrComp(oContract.m_right, "C", CompareMethod.Text) = 0, True, False)
                     ' TWS expiries must be in yyyyMMdd form; ParseExact throws on anything else,
                     ' which ends the update in the exception handler.
@@ -2804,7 +2804,7 @@ Public Class CIBClient
 
                     ' Option sub-positions are keyed by the OSI symbol built from call or put,
                     ' underlyer, expiry and strike.
-                    oSubPosition = oManager.Position(sSymbol, VT.enuSymbolType.Option)
+                    oSubPosition = oManager.Position(sSymbol, VT.enuSymbolType.enuSymbolTypeOption)
 
                     oOption = New ZenveLor.COption
                     oOption.Call = bOptionCall
@@ -2815,9 +2815,9 @@ Public Class CIBClient
                     oOption.Unit = nOptionUnit
 
                     If oSubPosition Is Nothing Then
-                        oSubPosition = VBU.CBrokerUtils.CreateSubPosition(oManager, oOption.Symbol, oSymbol.Country, oSymbol.Exchange, VT.enuSymbolType.Option, oOption)
+                        oSubPosition = VBU.CBrokerUtils.CreateSubPosition(oManager, oOption.Symbol, oSymbol.Country, oSymbol.Exchange, VT.enuSymbolType.enuSymbolTypeOption, oOption)
                         oManager.AddPosition(oSubPosition)
-                        moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionAdded, oSubPosition)
+                        moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
                     End If
 
                     If oSubPosition.OptionContract Is Nothing Then
@@ -2830,7 +2830,7 @@ Public Class CIBClient
                     If oSubPosition Is Nothing Then
                         oSubPosition = VBU.CBrokerUtils.CreateSubPosition(oManager, oSymbol)
                         oManager.AddPosition(oSubPosition)
-                        moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionAdded, oSubPosition)
+                        moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
 
                     End If
 
@@ -2842,7 +2842,7 @@ Public Class CIBClient
                 ' factor of 50 gives 1000.
                 If oSubPosition.EntryPrice <= 0 AndAlso dAverageCost <> 0 Then
                     oSubPosition.EntryDate = Now
-                    If oSubPosition.SymbolType = VT.enuSymbolType.Futures Then
+                    If oSubPosition.SymbolType = VT.enuSymbolType.enuSymbolTypeFuture Then
                         oSubPosition.EntryPrice = dAverageCost / oSubPosition.PriceFactor
                     Else
                         oSubPosition.EntryPrice = dAverageCost
@@ -2850,7 +2850,7 @@ Public Class CIBClient
                 End If
                 ' Stocks take TWS's unrealized P&L. Other types use the absolute market value
                 ' minus the average cost, so a value of -1200 against a cost of 1000 gives 200.
-                If oSymbol.SymbolType = VT.enuSymbolType.Stock Then
+                If oSymbol.SymbolType = VT.enuSymbolType.enuSymbolTypeStock Then
                     oSubPosition.CurrentPL = dUnrealizedPNL
                 Else
                     oSubPosition.CurrentPL = Math.Abs(dMarketValue) - dAverageCost
@@ -2875,7 +2875,7 @@ Public Class CIBClient
 
                 '  Broadcast an update event.
                 '
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
 
                 '  Is closed?
 
@@ -2897,13 +2897,13 @@ Public Class CIBClient
 
                     '  Broadcast an update event.
                     '
-                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionRemoved, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
                 End If
                 ' Runs for every update, including one that has just removed the position.
                 moOTUtility.SetFLPositionValue(oSubPosition)
             Else
                 VBU.CLogUtils.LogIt(String.Format("{0}: Symbol object could not be loaded.", _
-                                    oContract.m_symbol), VBU.CLogUtils.enuLogFrequency.Optional)
+                                    oContract.m_symbol), VBU.CLogUtils.enuLogFrequency.enuNormal)
 
             End If
 
@@ -3249,16 +3249,16 @@ Public Class CIBClient
         If mcolOpenOrders.ContainsOrder(sOrderNumber) Then
             oOrder = mcolOpenOrders.Order(sOrderNumber)
             oOrder.Message = sErrorMsg
-            oOrder.OrderEvent = VT.IOrder.enuOrderEvent.Rejected
+            oOrder.OrderEvent = VT.IOrder.enuOrderEvent.enuOrderRejected
 
             ' Removed before the position update so its quantity leaves the pending totals.
             ' Listeners receive a cancellation event whose order carries Rejected.
             mcolOpenOrders.RemoveOrder(sOrderNumber)
             UpdatePositionOnCancel(oOrder)
 
-            moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.OrderCancellation, oOrder)
+            moNotifyManager.NotifyOrderEvent(Broker, VBU.CNotificationManager.enuOrderEvent.enuOrderRemoved, oOrder)
             VBU.CLogUtils.LogIt(String.Format("{0}, {1}: Interactive Brokers Order Rejected (Order Number: {2}, Reason: {3}).", _
-                    oOrder.Symbol, oOrder.Exchange, oOrder.OrderNumber, oOrder.Message), VBU.CLogUtils.enuLogFrequency.Optional)
+                    oOrder.Symbol, oOrder.Exchange, oOrder.OrderNumber, oOrder.Message), VBU.CLogUtils.enuLogFrequency.enuNormal)
         End If
 
         ' For code 434 a cancel is also sent, whether or not the order was held locally.
@@ -3444,8 +3444,8 @@ Public Class CIBClient
                     moTimerMonitor = Nothing
                 End If
 
-                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.BrokerConnected, True, True)
-                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.BrokerStatusChanged, True, True)
+                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.enuConnect, True, True)
+                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.enuLogon, True, True)
 
                 '  Broadcast connection state to indicator plug-in.
                 moOTUtility.RelayBrokerConnection(True)
@@ -3547,7 +3547,7 @@ Public Class CIBClient
             ' BrokerDisconnected is sent on every call, including failed connects that never
             ' reached BrokerConnected.
             If Not moNotifyManager Is Nothing Then
-                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.BrokerDisconnected, True, True)
+                moNotifyManager.NotifyBrokerEvent(Broker, Name, VBU.CNotificationManager.enuBrokerEvent.enuDisconnect, True, True)
             End If
 
             Return True
@@ -3619,10 +3619,10 @@ Public Class CIBClient
             '  Add or update the subposition to the dataset.
             '
             If oManager.ContainsPosition(sSymbol, nSymbolType) Then
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
             Else
                 oManager.AddPosition(oSubPosition)
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionAdded, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
             End If
         Next
     End Sub
@@ -3658,9 +3658,9 @@ Public Class CIBClient
                     ' A sub-position with no position and nothing closeable is removed. One that
                     ' still holds quantity stays, with recounted pending totals.
                     oManager.RemovePosition(oSubPosition)
-                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionRemoved, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
                 Else
-                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
                 End If
 
                 moOTUtility.SetFLPositionValue(oSubPosition)
@@ -3732,10 +3732,10 @@ Public Class CIBClient
             '  Add or update the subposition to the dataset.
             '
             If oManager.ContainsPosition(sSymbol, nSymbolType) Then
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
             Else
                 oManager.AddPosition(oSubPosition)
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionAdded, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
             End If
         Next
     End Sub
@@ -3794,7 +3794,7 @@ Public Class CIBClient
 
             '  Update the position and closeable quantities.
             '
-            If nOrigAction = VT.IOrder.enuOrderAction.Buy Or nOrigAction = VT.IOrder.enuOrderAction.BuyToCover Then
+            If nOrigAction = VT.IOrder.enuOrderAction.enuBuy Or nOrigAction = VT.IOrder.enuOrderAction.enuCover Then
                 ' The full order or leg quantity is applied once, on completion, so partial fills
                 ' do not move AggregateQuantity. Buy and BuyToCover add; every other action
                 ' subtracts.
@@ -3843,15 +3843,15 @@ Public Class CIBClient
             If Not VBU.CBrokerUtils.IsSubPositionActive(oSubPosition) AndAlso oManager.NumActive = 0 Then
                 ' The manager leaves the open pool for history only when this sub-position is
                 ' inactive and no other in the manager is active.
-                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
                 mcolOpenPositions.RemovePosition(oManager)
                 VBU.CBrokerUtils.AddHistPosition(oManager, mcolHistPositions, Nothing)
             Else
                 If oManager.ContainsPosition(oSubPosition.Symbol, oSubPosition.SymbolType) Then
-                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionUpdated, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionUpdated, oSubPosition)
                 Else
                     oManager.AddPosition(oSubPosition)
-                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.PositionAdded, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Broker, VBU.CNotificationManager.enuPositionEvent.enuPositionAdded, oSubPosition)
                 End If
             End If
             moOTUtility.SetFLPositionValue(oSubPosition)
@@ -3874,7 +3874,7 @@ Public Class CIBClient
         oSubPosition.PendingBuyQuantity = 0
         oSubPosition.PendingSellQuantity = 0
         For Each oOrder In oOrders
-            If oOrder.OrderAction = VT.IOrder.enuOrderAction.Buy Or oOrder.OrderAction = VT.IOrder.enuOrderAction.BuyToCover Then
+            If oOrder.OrderAction = VT.IOrder.enuOrderAction.enuBuy Or oOrder.OrderAction = VT.IOrder.enuOrderAction.enuCover Then
                 oSubPosition.PendingBuyQuantity += oOrder.QuantityRemaining
             Else
                 oSubPosition.PendingSellQuantity += oOrder.QuantityRemaining

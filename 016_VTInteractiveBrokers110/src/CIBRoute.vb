@@ -57,15 +57,15 @@ Friend Class CIBRoute
                 Return mbAllowReserve
             ' MOO and MOC are tested before the general market test so their own flags decide,
             ' whatever IsMarketOrder returns for them.
-            Case Is = nOrderType = IOrder.enuOrderType.MOO
+            Case Is = nOrderType = IOrder.enuOrderType.enuMarketOpen
                 Return mbAllowMOO
-            Case Is = nOrderType = IOrder.enuOrderType.MOC
+            Case Is = nOrderType = IOrder.enuOrderType.enuMarketClose
                 Return mbAllowMOC
             Case Is = VelnoMex.COrderUtils.IsMarketOrder(nOrderType)
                 Return mbAllowMarket
             ' STOPLIMIT is tested before IsStopOrder for the same reason: its own flag decides,
             ' not mbAllowStop.
-            Case Is = nOrderType = IOrder.enuOrderType.STOPLIMIT
+            Case Is = nOrderType = IOrder.enuOrderType.enuStopLimit
                 Return mbAllowStopLimit
             Case Is = VelnoMex.COrderUtils.IsStopOrder(nOrderType)
                 Return mbAllowStop
@@ -85,11 +85,11 @@ Friend Class CIBRoute
     ''' </summary>
     Private Function IsAllowableTIF(ByVal nTimeInForce As IOrder.enuTimeInForce) As Boolean Implements IRoute.IsAllowableTIF
         Select Case nTimeInForce
-            Case IOrder.enuTimeInForce.DAY : Return mbAllowDay
-            Case IOrder.enuTimeInForce.DAYNB : Return mbAllowDayNB
-            Case IOrder.enuTimeInForce.DAYPLUS : Return mbAllowDayPlus
-            Case IOrder.enuTimeInForce.GTC : Return mbAllowGTC
-            Case IOrder.enuTimeInForce.IOC : Return mbAllowIOC
+            Case IOrder.enuTimeInForce.enuDay : Return mbAllowDay
+            Case IOrder.enuTimeInForce.enuDayNB : Return mbAllowDayNB
+            Case IOrder.enuTimeInForce.enuDayPlus : Return mbAllowDayPlus
+            Case IOrder.enuTimeInForce.enuGTC : Return mbAllowGTC
+            Case IOrder.enuTimeInForce.enuIOC : Return mbAllowIOC
         End Select
     End Function
 

@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports dao
-Imports ZenveLor.IOrder
 Imports SyvaNo
 Imports VelnoMex.COrderUtils
 Imports VelnoMex.modDBUtils
@@ -132,20 +131,20 @@ Friend Class CIBUtils
     ''' </summary>
     Friend Shared Function IBOrderTIFToDalriza(ByVal sTIF As String) As IOrder.enuTimeInForce
         Select Case True
-            Case StrComp(sTIF, ORDER_TIF_DAY, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.DAY
-            Case StrComp(sTIF, ORDER_TIF_GTC, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.GTC
-            Case StrComp(sTIF, ORDER_TIF_IOC, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.IOC
-            Case StrComp(sTIF, ORDER_TIF_OPG, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.OPG
+            Case StrComp(sTIF, ORDER_TIF_DAY, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.enuDay
+            Case StrComp(sTIF, ORDER_TIF_GTC, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.enuGTC
+            Case StrComp(sTIF, ORDER_TIF_IOC, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.enuIOC
+            Case StrComp(sTIF, ORDER_TIF_OPG, CompareMethod.Text) = 0 : Return IOrder.enuTimeInForce.enuOPG
         End Select
     End Function
 
     Friend Shared Function DalrizaOrderTIFToIB(ByVal nOrderTIF As IOrder.enuTimeInForce) As String
 
         Select Case nOrderTIF
-            Case IOrder.enuTimeInForce.DAY : Return (ORDER_TIF_DAY)
-            Case IOrder.enuTimeInForce.GTC : Return (ORDER_TIF_GTC)
-            Case IOrder.enuTimeInForce.IOC : Return (ORDER_TIF_IOC)
-            Case IOrder.enuTimeInForce.OPG : Return (ORDER_TIF_OPG)
+            Case IOrder.enuTimeInForce.enuDay : Return (ORDER_TIF_DAY)
+            Case IOrder.enuTimeInForce.enuGTC : Return (ORDER_TIF_GTC)
+            Case IOrder.enuTimeInForce.enuIOC : Return (ORDER_TIF_IOC)
+            Case IOrder.enuTimeInForce.enuOPG : Return (ORDER_TIF_OPG)
             Case Else
                 Return "Unknown TIF(" & CStr(nOrderTIF) & ")"
         End Select
@@ -158,14 +157,14 @@ Friend Class CIBUtils
     ''' </summary>
     Friend Shared Function IBOrderTypeToDalriza(ByVal sOrderType As String) As IOrder.enuOrderType
         Select Case True
-            Case StrComp(sOrderType, ORDER_MARKET, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.Market
-            Case StrComp(sOrderType, ORDER_MARKET_CLOSE, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.MOC
-            Case StrComp(sOrderType, ORDER_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.LimitReserve
-            Case StrComp(sOrderType, ORDER_LIMIT_CLOSE, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.LimitClose
-            Case StrComp(sOrderType, ORDER_STOP_MARKET, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.StopMarket
-            Case StrComp(sOrderType, ORDER_STOP_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.StopLimit
-            Case StrComp(sOrderType, ORDER_STOP_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.STOPLIMIT
-            Case StrComp(sOrderType, ORDER_TRAILING, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.Trailing
+            Case StrComp(sOrderType, ORDER_MARKET, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuMarket
+            Case StrComp(sOrderType, ORDER_MARKET_CLOSE, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuMarketClose
+            Case StrComp(sOrderType, ORDER_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuLimit
+            Case StrComp(sOrderType, ORDER_LIMIT_CLOSE, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuLimitClose
+            Case StrComp(sOrderType, ORDER_STOP_MARKET, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuStopMarket
+            Case StrComp(sOrderType, ORDER_STOP_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuStopLimit
+            Case StrComp(sOrderType, ORDER_STOP_LIMIT, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuStopLimit
+            Case StrComp(sOrderType, ORDER_TRAILING, CompareMethod.Text) = 0 : Return IOrder.enuOrderType.enuTrailingStop
         End Select
     End Function
 
@@ -176,15 +175,15 @@ Friend Class CIBUtils
     Friend Shared Function DalrizaOrderTypeToIB(ByVal nOrderType As IOrder.enuOrderType) As String
 
 		Select Case nOrderType
-			Case IOrder.enuOrderType.Market : Return (ORDER_MARKET)
-            Case IOrder.enuOrderType.MOO : Return (ORDER_MARKET)
-            Case IOrder.enuOrderType.MOC : Return (ORDER_MARKET_CLOSE)
-            Case IOrder.enuOrderType.LimitReserve : Return (ORDER_LIMIT)
-            Case IOrder.enuOrderType.LimitClose : Return (ORDER_LIMIT_CLOSE)
-            Case IOrder.enuOrderType.LimitDisc : Return (ORDER_LIMIT)
-            Case IOrder.enuOrderType.StopMarket : Return (ORDER_STOP_MARKET)
-            Case IOrder.enuOrderType.STOPLIMIT : Return (ORDER_STOP_LIMIT)
-            Case IOrder.enuOrderType.Trailing : Return (ORDER_TRAILING)
+			Case IOrder.enuOrderType.enuMarket : Return (ORDER_MARKET)
+            Case IOrder.enuOrderType.enuMarketOpen : Return (ORDER_MARKET)
+            Case IOrder.enuOrderType.enuMarketClose : Return (ORDER_MARKET_CLOSE)
+            Case IOrder.enuOrderType.enuLimit : Return (ORDER_LIMIT)
+            Case IOrder.enuOrderType.enuLimitClose : Return (ORDER_LIMIT_CLOSE)
+            Case IOrder.enuOrderType.enuDiscretionary : Return (ORDER_LIMIT)
+            Case IOrder.enuOrderType.enuStopMarket : Return (ORDER_STOP_MARKET)
+            Case IOrder.enuOrderType.enuStopLimit : Return (ORDER_STOP_LIMIT)
+            Case IOrder.enuOrderType.enuTrailingStop : Return (ORDER_TRAILING)
             Case Else
                 Return "Unknown OrderType(" & CStr(nOrderType) & ")"
         End Select
@@ -196,16 +195,16 @@ Friend Class CIBUtils
     ''' </summary>
     Friend Shared Function IBOrderActionToDalriza(ByVal sOrderAction As String) As IOrder.enuOrderAction
         Select Case True
-            Case StrComp(sOrderAction, ORDER_ACTION_BUY, CompareMethod.Text) = 0 : Return IOrder.enuOrderAction.Buy
-            Case StrComp(sOrderAction, ORDER_ACTION_SELL, CompareMethod.Text) = 0 : Return IOrder.enuOrderAction.Sell
+            Case StrComp(sOrderAction, ORDER_ACTION_BUY, CompareMethod.Text) = 0 : Return IOrder.enuOrderAction.enuBuy
+            Case StrComp(sOrderAction, ORDER_ACTION_SELL, CompareMethod.Text) = 0 : Return IOrder.enuOrderAction.enuSell
         End Select
     End Function
 
 	Friend Shared Function DalrizaOrderActionToIB(ByVal nOrderAction As IOrder.enuOrderAction) As String
 
 		Select Case nOrderAction
-			Case IOrder.enuOrderAction.Buy, IOrder.enuOrderAction.BuyCover : Return (ORDER_ACTION_BUY)
-            Case IOrder.enuOrderAction.Sell, IOrder.enuOrderAction.SellShort : Return (ORDER_ACTION_SELL)
+			Case IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuCover : Return (ORDER_ACTION_BUY)
+            Case IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuSellShort : Return (ORDER_ACTION_SELL)
             Case Else
                 Return "Unknown Order Action(" & CStr(nOrderAction) & ")"
         End Select
@@ -219,17 +218,17 @@ Friend Class CIBUtils
     Friend Shared Function IBOrderEventToDalriza(ByVal sOrderEvent As String) As IOrder.enuOrderEvent
         
         Select Case sOrderEvent.ToUpper()
-            Case ORDER_PENDING_SUBMIT : Return IOrder.enuOrderEvent.Accepted
-            Case ORDER_PENDING_API : Return IOrder.enuOrderEvent.AwaitingChange
-            Case ORDER_PENDING_CANCEL : Return IOrder.enuOrderEvent.AwaitingChange
-            Case ORDER_PRESUBMITTED : Return IOrder.enuOrderEvent.AwaitingChange
-            Case ORDER_SUBMITTED : Return IOrder.enuOrderEvent.Accepted
-            Case ORDER_CANCELLED : Return IOrder.enuOrderEvent.Cancelled
-            Case ORDER_CANCELLED_API : Return IOrder.enuOrderEvent.Cancelled
-            Case ORDER_FILLED : Return IOrder.enuOrderEvent.Filled
-            Case ORDER_INACTIVE : Return IOrder.enuOrderEvent.AwaitingChange
+            Case ORDER_PENDING_SUBMIT : Return IOrder.enuOrderEvent.enuOrderAcknowleged
+            Case ORDER_PENDING_API : Return IOrder.enuOrderEvent.enuOrderLive
+            Case ORDER_PENDING_CANCEL : Return IOrder.enuOrderEvent.enuOrderLive
+            Case ORDER_PRESUBMITTED : Return IOrder.enuOrderEvent.enuOrderLive
+            Case ORDER_SUBMITTED : Return IOrder.enuOrderEvent.enuOrderAcknowleged
+            Case ORDER_CANCELLED : Return IOrder.enuOrderEvent.enuOrderCanceled
+            Case ORDER_CANCELLED_API : Return IOrder.enuOrderEvent.enuOrderCanceled
+            Case ORDER_FILLED : Return IOrder.enuOrderEvent.enuOrderExecuting
+            Case ORDER_INACTIVE : Return IOrder.enuOrderEvent.enuOrderLive
             Case Else
-                Return IOrder.enuOrderEvent.AwaitingChange
+                Return IOrder.enuOrderEvent.enuOrderLive
         End Select
     End Function
 
@@ -239,16 +238,16 @@ Friend Class CIBUtils
     Friend Shared Function IBSymbolTypeToDalriza(ByVal sSecurityType As String) As enuSymbolType
         Select Case True
             Case StrComp(sSecurityType, SYMBOL_TYPE_STOCK, CompareMethod.Text) = 0
-                Return enuSymbolType.Stock
+                Return enuSymbolType.enuSymbolTypeStock
 
             Case StrComp(sSecurityType, SYMBOL_TYPE_FUTURE, CompareMethod.Text) = 0
-                Return enuSymbolType.Futures
+                Return enuSymbolType.enuSymbolTypeFuture
 
             Case StrComp(sSecurityType, SYMBOL_TYPE_OPTION, CompareMethod.Text) = 0
-                Return enuSymbolType.Options
+                Return enuSymbolType.enuSymbolTypeOption
 
             Case StrComp(sSecurityType, SYMBOL_TYPE_FOREX, CompareMethod.Text) = 0
-                Return enuSymbolType.ForeignExchange
+                Return enuSymbolType.enuSymbolTypeForex
             Case Else
                 Return -1
         End Select
@@ -259,13 +258,13 @@ Friend Class CIBUtils
     ''' </summary>
     Friend Shared Function DalrizaSecurityTypeToIB(ByVal nSymbolType As enuSymbolType) As String
         Select Case nSymbolType
-            Case enuSymbolType.Stock
+            Case enuSymbolType.enuSymbolTypeStock
                 Return SYMBOL_TYPE_STOCK
-            Case enuSymbolType.Futures
+            Case enuSymbolType.enuSymbolTypeFuture
                 Return SYMBOL_TYPE_FUTURE
-            Case enuSymbolType.Options
+            Case enuSymbolType.enuSymbolTypeOption
                 Return SYMBOL_TYPE_OPTION
-            Case enuSymbolType.ForeignExchange
+            Case enuSymbolType.enuSymbolTypeForex
                 Return SYMBOL_TYPE_FOREX
             Case Else
                 Return "Unknown Symbol Type (" & CStr(nSymbolType) & ")"
@@ -290,7 +289,7 @@ Friend Class CIBUtils
         Dim oTP As INSTradePeriodPC
         Dim rsCommod As Recordset
 
-        If nSymbolType = enuSymbolType.Futures Then
+        If nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
 
             ' An expiry too short to hold yyyyMM returns the TWS symbol unchanged, with no lookup.
             ' A Nothing expiry throws here.
@@ -336,7 +335,7 @@ Friend Class CIBUtils
 
                 ' oTP stays Nothing when no trade period manager exists, and is passed on as
                 ' Nothing.
-                If goTradePeriodMgr IsNot Nothing Then oTP = goTradePeriodMgr.DefaultTP(enuPeriodicity.Daily, 1)
+                If goTradePeriodMgr IsNot Nothing Then oTP = goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1)
                 ' The reference date is the expiry moved back Day + 1 days. For example, an expiry
                 ' on the 20th minus 21 days lands on the second-to-last day of the previous month.
                 sIBSymbol = CurrentFutureContract(sIBSymbol, sQuoteCode, sViewSymbol, _
@@ -344,7 +343,7 @@ Friend Class CIBUtils
             End If
             Return sIBSymbol
 
-        ElseIf nSymbolType = enuSymbolType.ForeignExchange Then
+        ElseIf nSymbolType = enuSymbolType.enuSymbolTypeForex Then
             'map pair to the base currency
             Return sIBSymbol & sCurrency
 

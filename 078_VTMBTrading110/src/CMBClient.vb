@@ -170,7 +170,7 @@ Partial Public Class CMBClient
             'Login
             If moMBCommManager.DoLogin(1027, msUserID, msPassword, "") Then
                 ZenveLor.modMain.goProcess.ProcessMajor = ZenveLor.modLocalize.TL("Connecting to '%1'", Broker)
-                SyvaNo.CLogUtils.LogIt(String.Format("Connecting to '{0}'", Broker), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("Connecting to '{0}'", Broker), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                 ' Each wait can use the whole timeout, so a failed login may block for up to twice
                 ' nTimeout. With nTimeout 30 that is up to 60 seconds. Both waits pump messages so
                 ' the queued logon handlers can set the flags they poll.
@@ -256,7 +256,7 @@ Partial Public Class CMBClient
             TerminateMBObjects()
             ' BrokerDisconnected is sent on every Disconnect, including the one Connect makes
             ' after a failed login.
-            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Broker, Name, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerDisconnected, True, False)
+            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Broker, Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuDisconnect, True, False)
             Disconnect = True
         Finally
             ' The Finally resets both guards even when teardown throws. With no Catch here, the
@@ -361,59 +361,59 @@ Partial Public Class CMBClient
 
             ' The same four actions are offered for every symbol and order type below.
             ReDim alOrderActionSupport(3)
-            alOrderActionSupport(0) = ZenveLor.IOrder.enuOrderAction.BuyToOpen
-            alOrderActionSupport(1) = ZenveLor.IOrder.enuOrderAction.SellToClose
-            alOrderActionSupport(2) = ZenveLor.IOrder.enuOrderAction.SellShort
-            alOrderActionSupport(3) = ZenveLor.IOrder.enuOrderAction.BuyToClose
+            alOrderActionSupport(0) = ZenveLor.IOrder.enuOrderAction.enuBuy
+            alOrderActionSupport(1) = ZenveLor.IOrder.enuOrderAction.enuSell
+            alOrderActionSupport(2) = ZenveLor.IOrder.enuOrderAction.enuSellShort
+            alOrderActionSupport(3) = ZenveLor.IOrder.enuOrderAction.enuCover
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_Unknown, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_ETFS, ZenveLor.IOrder.enuOrderType.OrdType_Unknown, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_Unknown, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Options, ZenveLor.IOrder.enuOrderType.OrdType_Unknown, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Forex, ZenveLor.IOrder.enuOrderType.OrdType_Unknown, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuNoOrder, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuNoOrder, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuNoOrder, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuNoOrder, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeForex, ZenveLor.IOrder.enuOrderType.enuNoOrder, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Forex, ZenveLor.IOrder.enuOrderType.OrdType_Limit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_Limit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_Limit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeForex, ZenveLor.IOrder.enuOrderType.enuLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_Stop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_Stop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuStopMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuStopMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Forex, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Index, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_ETFS, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Options, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeForex, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeIndex, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_StopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_ETFS, ZenveLor.IOrder.enuOrderType.OrdType_StopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_StopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Options, ZenveLor.IOrder.enuOrderType.OrdType_StopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_ETFS, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Options, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuTrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFund, ZenveLor.IOrder.enuOrderType.enuTrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuTrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuTrailingStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay}, False)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Forex, ZenveLor.IOrder.enuOrderType.OrdType_StopL2L, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_StopL2L, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_StopL2L, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeForex, ZenveLor.IOrder.enuOrderType.enuLimitStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuLimitStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuLimitStop, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Forex, ZenveLor.IOrder.enuOrderType.OrdType_Delta, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_Delta, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_Delta, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeForex, ZenveLor.IOrder.enuOrderType.enuReservePEG, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuReservePEG, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuReservePEG, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, True)
 
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Equity, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Futures, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStopLimit, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_GTC, ZenveLor.IOrder.enuTimeInForce.TIFType_None}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeStock, ZenveLor.IOrder.enuOrderType.enuLimitTrail, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuDayPlus, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeFuture, ZenveLor.IOrder.enuOrderType.enuLimitTrail, alOrderActionSupport, asRouteSupport, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuGTC, ZenveLor.IOrder.enuTimeInForce.enuNone}, False)
 
             'Options use the default route only
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_Market, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_Limit, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_Delta, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_StopL2L, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, True)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStopLimit, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
-            .AddOrderTypeSupport(ZenveLor.enuSymbolType.ST_Option, ZenveLor.IOrder.enuOrderType.OrdType_TrailingStopL2L, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.TIFType_Day, ZenveLor.IOrder.enuTimeInForce.TIFType_MKT}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuMarket, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuLimit, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuReservePEG, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuLimitStop, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, True)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuLimitTrail, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
+            .AddOrderTypeSupport(ZenveLor.enuSymbolType.enuSymbolTypeOption, ZenveLor.IOrder.enuOrderType.enuStopTrail, alOrderActionSupport, asEmpty, New ZenveLor.IOrder.enuTimeInForce() {ZenveLor.IOrder.enuTimeInForce.enuDay, ZenveLor.IOrder.enuTimeInForce.enuDayPlus}, False)
 
             ' Leverage is the value given to Connect, and all-or-none is never offered.
             .MaxLeverage = mfMaxLeverage
@@ -431,7 +431,7 @@ Partial Public Class CMBClient
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
             ' This relies on the order of enuOrderEvent: states up to and including osOpen count
             ' as cancellable, and every later state is skipped.
-            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.osOpen Then
+            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
                 ' Cancelling stops at the first failure and sError holds that failure. Orders
                 ' already cancelled stay cancelled, and an empty list returns True.
@@ -448,7 +448,7 @@ Partial Public Class CMBClient
 
         bReturn = True
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry)
-            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.osOpen Then
+            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bReturn Then Return False
             End If
@@ -464,7 +464,7 @@ Partial Public Class CMBClient
         bReturn = True
         For Each oOrder In mcolOpenOrders.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
             ' When closing by underlyer, expired orders are cancelled too.
-            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.osOpen OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osExpired Then
+            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive OrElse oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExpired Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bReturn Then Return False
             End If
@@ -479,7 +479,7 @@ Partial Public Class CMBClient
 
         bReturn = True
         For Each oOrder In mcolOpenOrders.OrdersByAccount(sAccountName)
-            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.osOpen Then
+            If oOrder.OrderEvent <= ZenveLor.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
                 If Not bReturn Then Return False
             End If
@@ -497,10 +497,10 @@ Partial Public Class CMBClient
 
         'Check execution log for this order
         If mcolOpenOrders.ContainsOrder(sOrderNumber) Then
-            oOrder = mcolOpenOrders.get_Order(sOrderNumber)
+            oOrder = mcolOpenOrders.Order(sOrderNumber)
 
             'Cancel the order
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading cancelling order (Order Number: {2}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading cancelling order (Order Number: {2}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ' Cancel may fill sError. That message is kept, and the timeout text below is used
             ' only when sError is still empty.
@@ -510,20 +510,20 @@ Partial Public Class CMBClient
             ' happens when OnRemove handles the broker's remove event.
             bSuccess = WaitForOrderCancellation(sOrderNumber, TimeSpan.FromSeconds(mnTimeout))
             If bSuccess Then
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading order cancelled (Order Number: {2}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading order cancelled (Order Number: {2}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
             Else
                 If sError Is Nothing OrElse sError.Length <= 0 Then
                     sError = TL("Attempting to cancel order#: '%1' has timed out.  Please try again later.", sOrderNumber)
                 End If
 
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading order cancellation failed (Order Number: {2}, Reason: {3}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber, sError), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading order cancellation failed (Order Number: {2}, Reason: {3}).", oOrder.Symbol, oOrder.Exchange, sOrderNumber, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
             End If
             ZenveLor.modMain.goProcess.ProcessMajor = ""
             Return bSuccess
         Else
             sError = TL("The given order number '%1' does not exist!", sOrderNumber)
 
-            SyvaNo.CLogUtils.LogIt(String.Format("MB Trading order cancellation failed (Order Number: {0}, Reason: {1}).", sOrderNumber, sError), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("MB Trading order cancellation failed (Order Number: {0}, Reason: {1}).", sOrderNumber, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             Return False
         End If
@@ -548,19 +548,19 @@ Partial Public Class CMBClient
         'Cancel all of the open orders first
         If Not CancelOrdersByUnderlyer(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType, sOrderToken) Then
             'Some error occurred
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sOrderToken), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Failed to cancel orders for symbol during position closure. Error: {1}", sUnderlyer, sOrderToken), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
         End If
 
         'Find the position manager
         If mcolAccounts.ContainsAccount(sAccountName) Then
-            oPositionManager = mcolOpenPositions.get_Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
+            oPositionManager = mcolOpenPositions.Position(sAccountName, sUnderlyer, sCountry, sExchange, nSymbolType)
             If oPositionManager IsNot Nothing Then
                 If oPositionManager.NumPositions > 0 Then
                     ' Short sub-positions close first. Only short option legs wait for their
                     ' closing order to finish before the next leg is sent. The loop stops at the
                     ' first failure and sError holds its message.
                     For Each oSubPosition As ZenveLor.IPosition In oPositionManager.PositionsShortFirst
-                        bSuccess = bSuccess AndAlso CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Option AndAlso oSubPosition.AggregateQuantity < 0, sError)
+                        bSuccess = bSuccess AndAlso CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso oSubPosition.AggregateQuantity < 0, sError)
                         If Not bSuccess Then Exit For 'A Sub-Position close failed.  Don't try to close any more.
                     Next
                 Else
@@ -581,7 +581,7 @@ Partial Public Class CMBClient
     ''' Closes without waiting for the fill. After an exception that is logged here, the result is
     ''' False.
     ''' </summary>
-    Public Function CloseSubPosition(ByVal oSubPosition As ZenveLor.IPosition, ByRef sError As String) As Boolean
+    Public Function CloseSubPosition(ByVal oSubPosition As ZenveLor.IPosition, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.CloseSubPosition
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -606,7 +606,7 @@ Partial Public Class CMBClient
             bSuccess = True
             For Each oPositionManager In aoPositionManagerList
                 For Each oSubPosition As ZenveLor.IPosition In oPositionManager.PositionsShortFirst()
-                    bSuccess = bSuccess And CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Option AndAlso oSubPosition.AggregateQuantity < 0, sError)
+                    bSuccess = bSuccess And CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso oSubPosition.AggregateQuantity < 0, sError)
                     If Not bSuccess Then
                         Exit For
                     End If
@@ -687,7 +687,7 @@ Partial Public Class CMBClient
         bSuccess = True
         For Each oPositionManager As ZenveLor.IPositionManager In mcolOpenPositions.Positions()
             For Each oSubPosition As ZenveLor.IPosition In oPositionManager.PositionsShortFirst()
-                bSuccess = bSuccess And CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Option AndAlso oSubPosition.AggregateQuantity < 0, sError)
+                bSuccess = bSuccess And CloseSubPositionInternal(oSubPosition, oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption AndAlso oSubPosition.AggregateQuantity < 0, sError)
                 If Not bSuccess Then
                     Exit For
                 End If
@@ -720,7 +720,7 @@ Partial Public Class CMBClient
         Dim oMBAccount As MBTORDERSLib.MbtAccount
 
         If mcolAccounts.ContainsAccount(sAccountName) Then
-            oAccount = mcolAccounts.get_Account(sAccountName)
+            oAccount = mcolAccounts.Account(sAccountName)
 
             ' The broker account is found by the platform account's number, not its name.
             oMBAccount = Me.moMBOrderClient.Accounts.FindBySemiDelimited(oAccount.AccountNumber)
@@ -733,7 +733,7 @@ Partial Public Class CMBClient
         End If
     End Function
 
-    Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean
+    Public Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.DeleteAccount
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -745,7 +745,7 @@ Partial Public Class CMBClient
         End Try
     End Function
 
-    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements ZenveLor.IBrokerClient.DeleteAllAccounts
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -792,20 +792,20 @@ Partial Public Class CMBClient
         ' An option contract makes this an ST_Option order, and the underlyer is the symbol that
         ' gets looked up. From here on oSymbolDef describes the underlyer.
         If Not oOrderDetails.OptionContract Is Nothing Then
-            oOrderDetails.nSymbolType = ZenveLor.enuSymbolType.ST_Option
+            oOrderDetails.nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption
             sNirvSymbol = oOrderDetails.OptionContract.UnderlyingSymbol
         End If
         moOTUtility.GetSymbolInfo(sNirvSymbol, Me.Country, oSymbolDef)
         sExchange = If(oSymbolDef Is Nothing, "N/A", oSymbolDef.Exchange)
-        SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading Place Order (Order Type: {2}).", oOrderDetails.sSymbol, sExchange, VelnoMex.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+        SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading Place Order (Order Type: {2}).", oOrderDetails.sSymbol, sExchange, VelnoMex.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
         If Not oSymbolDef Is Nothing Then
             ' A caller that gives ST_None takes the symbol's own type.
-            If oOrderDetails.nSymbolType = ZenveLor.enuSymbolType.ST_None Then
+            If oOrderDetails.nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeInvalid Then
                 oOrderDetails.nSymbolType = oSymbolDef.SymbolType
             End If
 
-            If (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_Equity) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_ETFS) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_Futures) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_Options) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_Forex) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_ForexIB) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.ST_Option) Then
+            If (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeStock) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeFund) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeFuture) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeOption) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeForex) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeForexBase) And (oOrderDetails.nSymbolType <> ZenveLor.enuSymbolType.enuSymbolTypeOption) Then
                 sOrderToken = TL("The symbol type for symbol '%1' is not supported by MB Trading.", oOrderDetails.sSymbol)
                 Return False
             End If
@@ -816,7 +816,7 @@ Partial Public Class CMBClient
             End If
 
             'Get needed objects for order entry
-            oAccount = Me.moMBOrderClient.Accounts.FindBySemiDelimited(mcolAccounts.get_Account(oOrderDetails.sAccountName).AccountNumber)
+            oAccount = Me.moMBOrderClient.Accounts.FindBySemiDelimited(mcolAccounts.Account(oOrderDetails.sAccountName).AccountNumber)
 
             'Handle option
             If oOrderDetails.OptionContract Is Nothing Then
@@ -826,7 +826,7 @@ Partial Public Class CMBClient
                 sMBSymbol = Me.moVendorUtils.VendorSymbol(oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType, CMBUtils.FuturesTranslationID, CMBUtils.IndexTranslationID, "")
                 sBrokerSymbol = sMBSymbol
             Else
-                sMBSymbol = Me.moVendorUtils.VendorSymbol(oOrderDetails.OptionContract.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, ZenveLor.enuSymbolType.ST_Option, CMBUtils.FuturesTranslationID, CMBUtils.IndexTranslationID, "")
+                sMBSymbol = Me.moVendorUtils.VendorSymbol(oOrderDetails.OptionContract.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, ZenveLor.enuSymbolType.enuSymbolTypeOption, CMBUtils.FuturesTranslationID, CMBUtils.IndexTranslationID, "")
                 sBrokerSymbol = sNirvSymbol
                 nExpirationMonth = oOrderDetails.OptionContract.ExpirationDate.Month
                 nExpirationYear = oOrderDetails.OptionContract.ExpirationDate.Year
@@ -834,23 +834,23 @@ Partial Public Class CMBClient
             End If
 
             'Is this a FX contract?
-            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_Forex) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_ForexIB)) AndAlso InStr(sMBSymbol, "/", CompareMethod.Text) = 0 Then
+            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForexBase)) AndAlso InStr(sMBSymbol, "/", CompareMethod.Text) = 0 Then
                 sOrderToken = TL("The given Forex symbol '%1' is not supported by MB Trading.", sMBSymbol)
                 Return False
             End If
 
             'Make sure that the account is permed to trade the given asset class
-            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_Equity) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_ETFS)) And oAccount.PermedForEquities = False Then
+            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeStock) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFund)) And oAccount.PermedForEquities = False Then
                 sOrderToken = TL("You cannot trade equities with this account ('%1') please use a different account.", oAccount.Account)
                 Return False
             End If
 
-            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_Futures) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_Options)) And oAccount.PermedForFutures = False Then
+            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption)) And oAccount.PermedForFutures = False Then
                 sOrderToken = TL("You cannot trade futures with this account ('%1') please use a different account.", oAccount.Account)
                 Return False
             End If
 
-            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_Forex) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.ST_ForexIB)) And oAccount.PermedForForex = False Then
+            If ((oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Or (oSymbolDef.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForexBase)) And oAccount.PermedForForex = False Then
                 sOrderToken = TL("You cannot trade the forex with this account ('%1') please use a different account.", oAccount.Account)
                 Return False
             End If
@@ -864,7 +864,7 @@ Partial Public Class CMBClient
             ' The route is looked up before the rename below because mcolRoutes is keyed by
             ' platform names. LoadRoutes stored the MB default route under
             ' COrderUtils.DefaultRoute.
-            oMBRoute = mcolRoutes.get_Route(oOrderDetails.sOrderRoute)
+            oMBRoute = mcolRoutes.Route(oOrderDetails.sOrderRoute)
 
             'If this is a default route replace it with the MB route name
             If oMBRoute.DefaultRoute = True Then
@@ -875,8 +875,8 @@ Partial Public Class CMBClient
 
             'MBTX route only supports DAY orders
             'Convert GTC requests to DAY
-            If StrComp(oOrderDetails.sOrderRoute, DEFAULT_MB_ROUTE_AB, CompareMethod.Text) = 0 And oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.TIFType_GTC Then
-                oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.TIFType_Day
+            If StrComp(oOrderDetails.sOrderRoute, DEFAULT_MB_ROUTE_AB, CompareMethod.Text) = 0 And oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuGTC Then
+                oOrderDetails.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuDay
             End If
 
             If Not oMBRoute.IsAllowableOrderType(oOrderDetails.nOrderType) Then
@@ -904,7 +904,7 @@ Partial Public Class CMBClient
                 ' The rebuilt time is read as US Central time and converted to UTC before it goes
                 ' to Submit. Callers therefore give the trigger in Central time whatever the
                 ' machine's own zone is.
-                oOrderDetails.dTriggerTime = VelnoMex.modUtilityMain.goTradePeriodMgr.TimeZoneMgr.ConvertDateToUTC(oOrderDetails.dTriggerTime, ZenveLor.enuNSTimeZone.NSTZ_Central, True)
+                oOrderDetails.dTriggerTime = VelnoMex.modUtilityMain.goTradePeriodMgr.TimeZoneMgr.ConvertDateToUTC(oOrderDetails.dTriggerTime, ZenveLor.enuNSTimeZone.enuTZCentral, True)
             End If
 
             ' The numeric arguments go to Submit as they stand, and Submit's result is returned
@@ -937,7 +937,7 @@ Partial Public Class CMBClient
 
         'Check to see if the order number is in the open order collection
         If mcolOpenOrders.ContainsOrder(sOrderNumber) Then
-            oOpenOrder = mcolOpenOrders.get_Order(sOrderNumber)
+            oOpenOrder = mcolOpenOrders.Order(sOrderNumber)
         Else
             sError = TL("Order number '%1' cannot be found!", sOrderNumber)
             Return False
@@ -973,7 +973,7 @@ Partial Public Class CMBClient
                 dStopPriceToSubmit = oOrderDetails.dStopPrice
             End If
 
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading replacing order (Order Type: {2}).", oOpenOrder.Symbol, oOpenOrder.Exchange, VelnoMex.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading replacing order (Order Type: {2}).", oOpenOrder.Symbol, oOpenOrder.Exchange, VelnoMex.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType)), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ZenveLor.modMain.goProcess.ProcessMajor = TL("Replacing '%1' order for '%2'.", VelnoMex.COrderUtils.OrderTypeToString(oOrderDetails.nOrderType), oOrderDetails.sSymbol)
 
@@ -1036,7 +1036,7 @@ Partial Public Class CMBClient
     ''' Only the Auto, LiveAuto and Replay modes are accepted.
     ''' </summary>
     Private Function SupportedMode(ByVal nMode As ZenveLor.enuMode) As Boolean Implements ZenveLor.IBrokerClient.SupportedMode
-        Return (nMode = ZenveLor.enuMode.Auto) Or (nMode = ZenveLor.enuMode.LiveAuto) Or (nMode = ZenveLor.enuMode.Replay)
+        Return (nMode = ZenveLor.enuMode.AUTO_MODE) Or (nMode = ZenveLor.enuMode.REAL_MODE) Or (nMode = ZenveLor.enuMode.SIMULATION_MODE)
     End Function
 
     Private Sub AddOpenNotification(ByVal oNotification As ZenveLor.IOrderNotification) Implements ZenveLor.IBrokerClient.AddOpenNotification
@@ -1056,7 +1056,7 @@ Partial Public Class CMBClient
 
     End Sub
 
-    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short)
+    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short) Implements ZenveLor.IBrokerClient.ProcessEntirePortfolio
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1087,7 +1087,7 @@ Partial Public Class CMBClient
 
         'We can only trade futures during regular trading hours.
         If bOpenPos = True Then
-            oTradePeriod = VelnoMex.modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, ZenveLor.enuPeriodicity.Daily, 1, ZenveLor.enuNSTimeZone.NSTZ_None, Nothing)
+            oTradePeriod = VelnoMex.modUtilityMain.goTradePeriodMgr.GetReference(sSymbol, sCountry, sExchange, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, ZenveLor.enuNSTimeZone.enuTZSystem, Nothing)
 
             If oTradePeriod.InSession(Date.Now) = False Then
                 sError = TL("You cannot close a position outside of regular trading hours." & vbCrLf & "MB Trading does not have Market GTC support.")
@@ -1102,7 +1102,7 @@ Partial Public Class CMBClient
         Return Me.moVendorUtils.VendorSymbol(sSymbol, sCountry, sExchange, nSymbolType, CMBUtils.FuturesTranslationID, CMBUtils.IndexTranslationID, "")
     End Function
 
-    Public Sub UpdateEquityCurve(ByVal sAccountName As String)
+    Public Sub UpdateEquityCurve(ByVal sAccountName As String) Implements ZenveLor.IBrokerClient.UpdateEquityCurve
 
     End Sub
 
@@ -1282,7 +1282,7 @@ Partial Public Class CMBClient
     'MDI_Main_ServerHealthUpdate
     Private Delegate Sub del_OnHealthUpdate(ByVal nIndex As MBTCOMLib.enumServerIndex, ByVal nState As MBTQUOTELib.enumConnectionState)
     Private mdelOnHealthUpdate As New del_OnHealthUpdate(AddressOf OnHealthUpdate)
-    Private Sub moMBCommManager_OnHealthUpdate(ByVal nIndex As MBTCOMLib.enumServerIndex, ByVal nState As MBTQUOTELib.enumConnectionState)
+    Private Sub moMBCommManager_OnHealthUpdate(ByVal nIndex As MBTCOMLib.enumServerIndex, ByVal nState As MBTQUOTELib.enumConnectionState) Handles moMBCommManager.OnHealthUpdate
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1304,7 +1304,7 @@ Partial Public Class CMBClient
     'mdi_Main_OnHalt - Called when DTL calls RequestCriticalShutDown
     Private Delegate Sub del_OnCriticalShutdown()
     Private mdelOnCriticalShutdown As New del_OnCriticalShutdown(AddressOf OnCriticalShutdown)
-    Private Sub moMBCommManager_OnCriticalShutdown()
+    Private Sub moMBCommManager_OnCriticalShutdown() Handles moMBCommManager.OnCriticalShutdown
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1322,7 +1322,7 @@ Partial Public Class CMBClient
     'Called when quotes server succesfully establishes a connection to the quotes server.
     Private Delegate Sub del_OnQuoteServerConnect(ByVal lErrorCode As Integer)
     Private mdelOnQuoteServerConnect As New del_OnQuoteServerConnect(AddressOf OnQuotesServerConnect)
-    Private Sub moMBQuotesClient_OnConnect(ByVal lErrorCode As Integer)
+    Private Sub moMBQuotesClient_OnConnect(ByVal lErrorCode As Integer) Handles moMBQuotesClient.OnConnect
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1344,7 +1344,7 @@ Partial Public Class CMBClient
     'Called when the quotes server terminates connection to the server.
     Private Delegate Sub del_OnQuoteServerClose(ByVal lErrorCode As Integer)
     Private mdelOnQuoteServerClose As New del_OnQuoteServerClose(AddressOf OnQuotesServerClose)
-    Private Sub moMBQuotesClient_OnClose(ByVal lErrorCode As Integer)
+    Private Sub moMBQuotesClient_OnClose(ByVal lErrorCode As Integer) Handles moMBQuotesClient.OnClose
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1364,7 +1364,7 @@ Partial Public Class CMBClient
     'Raised when the quotes server has successfully logged on and QTS_OK is about to be issued.
     Private Delegate Sub del_OnQuoteServerLogonSucceed()
     Private mdelOnQuoteServerLogonSucceed As New del_OnQuoteServerLogonSucceed(AddressOf OnQuotesServerLogonSucceed)
-    Private Sub moMBQuotesClient_OnLogonSucceed()
+    Private Sub moMBQuotesClient_OnLogonSucceed() Handles moMBQuotesClient.OnLogonSucceed
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1384,7 +1384,7 @@ Partial Public Class CMBClient
     'Called when Order server succesfully establishes a connection to the Order server.
     Private Delegate Sub del_OnOrderServerConnect(ByVal lErrorCode As Integer)
     Private mdelOnOrderServerConnect As New del_OnOrderServerConnect(AddressOf OnOrderServerConnect)
-    Private Sub moMBOrderClient_OnConnect(ByVal lErrorCode As Integer)
+    Private Sub moMBOrderClient_OnConnect(ByVal lErrorCode As Integer) Handles moMBOrderClient.OnConnect
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1404,7 +1404,7 @@ Partial Public Class CMBClient
     'Called when the Order server terminates connection to the server.
     Private Delegate Sub del_OnOrderServerClose(ByVal lErrorCode As Integer)
     Private mdelOnOrderServerClose As New del_OnOrderServerClose(AddressOf OnOrderServerClose)
-    Private Sub moMBOrderClient_OnClose(ByVal lErrorCode As Integer)
+    Private Sub moMBOrderClient_OnClose(ByVal lErrorCode As Integer) Handles moMBOrderClient.OnClose
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1422,7 +1422,7 @@ Partial Public Class CMBClient
     'Raised when the Order server has successfully logged on.
     Private Delegate Sub del_OnOrderServerLogonSucceed()
     Private mdelOnOrderServerLogonSucceed As New del_OnOrderServerLogonSucceed(AddressOf OnOrderServerLogonSucceed)
-    Private Sub moMBOrderClient_OnLogonSucceed()
+    Private Sub moMBOrderClient_OnLogonSucceed() Handles moMBOrderClient.OnLogonSucceed
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1442,7 +1442,7 @@ Partial Public Class CMBClient
     'Raised when an account description is available.
     Private Delegate Sub del_OnAccountLoaded(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
     Private mdelOnAccountLoaded As New del_OnAccountLoaded(AddressOf OnAccountLoaded)
-    Private Sub moMBOrderClient_OnAccountLoaded(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
+    Private Sub moMBOrderClient_OnAccountLoaded(ByVal oMBAccount As MBTORDERSLib.MbtAccount) Handles moMBOrderClient.OnAccountLoaded
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1462,7 +1462,7 @@ Partial Public Class CMBClient
     'Raised when an account's balance data is available.
     Private Delegate Sub del_OnBalanceUpdate(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
     Private mdelOnBalanceUpdate As New del_OnBalanceUpdate(AddressOf OnBalanceUpdate)
-    Private Sub moMBOrderClient_OnBalanceUpdate(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
+    Private Sub moMBOrderClient_OnBalanceUpdate(ByVal oMBAccount As MBTORDERSLib.MbtAccount) Handles moMBOrderClient.OnBalanceUpdate
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1482,7 +1482,7 @@ Partial Public Class CMBClient
     'Raised when the current default account has changed (either by command, by logon or because the current account was removed).  
     Private Delegate Sub del_OnDefaultAccountChanged(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
     Private mdelOnDefaultAccountChanged As New del_OnDefaultAccountChanged(AddressOf OnDefaultAccountChanged)
-    Private Sub moMBOrderClient_OnDefaultAccountChanged(ByVal oMBAccount As MBTORDERSLib.MbtAccount)
+    Private Sub moMBOrderClient_OnDefaultAccountChanged(ByVal oMBAccount As MBTORDERSLib.MbtAccount) Handles moMBOrderClient.OnDefaultAccountChanged
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1502,7 +1502,7 @@ Partial Public Class CMBClient
     'Raised when an order is submitted.
     Private Delegate Sub del_OnSubmit(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnSubmit As New del_OnSubmit(AddressOf OnSubmit)
-    Private Sub moMBOrderClient_OnSubmit(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnSubmit(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnSubmit
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1523,7 +1523,7 @@ Partial Public Class CMBClient
     'Raised when an order is acknowledged.
     Private Delegate Sub del_OnAcknowledge(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnAcknowledge As New del_OnAcknowledge(AddressOf OnAcknowledge)
-    Private Sub moMBOrderClient_OnAcknowledge(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnAcknowledge(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnAcknowledge
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1544,7 +1544,7 @@ Partial Public Class CMBClient
     'Raised when an order is executed.
     Private Delegate Sub del_OnExecute(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnExecute As New del_OnAcknowledge(AddressOf OnExecute)
-    Private Sub moMBOrderClient_OnExecute(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnExecute(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnExecute
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1567,7 +1567,7 @@ Partial Public Class CMBClient
     '     the original order on the open order table with the new stats
     Private Delegate Sub del_OnReplacedPlaced(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnReplacePlaced As New del_OnReplacedPlaced(AddressOf OnReplacePlaced)
-    Private Sub moMBOrderClient_OnReplacePlaced(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnReplacePlaced(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnReplacePlaced
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1588,7 +1588,7 @@ Partial Public Class CMBClient
     'Raised when an Replace is rejected.
     Private Delegate Sub del_OnReplaceRejected(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnReplaceRejected As New del_OnReplaceRejected(AddressOf OnReplaceRejected)
-    Private Sub moMBOrderClient_OnReplaceRejected(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnReplaceRejected(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnReplaceRejected
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1609,7 +1609,7 @@ Partial Public Class CMBClient
     'Raised when an order is removed from the open order list.
     Private Delegate Sub del_OnRemove(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
     Private mdelOnRemove As New del_OnRemove(AddressOf OnRemove)
-    Private Sub moMBOrderClient_OnRemove(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder)
+    Private Sub moMBOrderClient_OnRemove(ByVal oMBOpenOrder As MBTORDERSLib.MbtOpenOrder) Handles moMBOrderClient.OnRemove
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1630,7 +1630,7 @@ Partial Public Class CMBClient
     'Raised when a history record of an order is added.
     Private Delegate Sub del_OnHistoryAdded(ByVal oMBHistOrder As MBTORDERSLib.MbtOrderHistory)
     Private mdelOnHistoryAdded As New del_OnHistoryAdded(AddressOf OnHistoryAdded)
-    Private Sub moMBOrderClient_OnHistoryAdded(ByVal oMBHistOrder As MBTORDERSLib.MbtOrderHistory)
+    Private Sub moMBOrderClient_OnHistoryAdded(ByVal oMBHistOrder As MBTORDERSLib.MbtOrderHistory) Handles moMBOrderClient.OnHistoryAdded
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1651,7 +1651,7 @@ Partial Public Class CMBClient
     'Raised when a position is made available.
     Private Delegate Sub del_OnPositionAdded(ByVal oMBPosition As MBTORDERSLib.MbtPosition)
     Private mdelOnPositionAdded As New del_OnPositionAdded(AddressOf OnPositionAdded)
-    Private Sub moMBOrderClient_OnPositionAdded(ByVal oMBPosition As MBTORDERSLib.MbtPosition)
+    Private Sub moMBOrderClient_OnPositionAdded(ByVal oMBPosition As MBTORDERSLib.MbtPosition) Handles moMBOrderClient.OnPositionAdded
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1672,7 +1672,7 @@ Partial Public Class CMBClient
     'Raised when a position with the same account, symbol, strategy and underlier are applied to an existing position.
     Private Delegate Sub del_OnPositionUpdated(ByVal oMBPosition As MBTORDERSLib.MbtPosition)
     Private mdelOnPositionUpdated As New del_OnPositionUpdated(AddressOf OnPositionUpdated)
-    Private Sub moMBOrderClient_OnPositionUpdated(ByVal oMBPosition As MBTORDERSLib.MbtPosition)
+    Private Sub moMBOrderClient_OnPositionUpdated(ByVal oMBPosition As MBTORDERSLib.MbtPosition) Handles moMBOrderClient.OnPositionUpdated
         Dim sStackTrace As String = String.Empty
 
         Try
@@ -1710,7 +1710,7 @@ Partial Public Class CMBClient
             ' Each server index keeps only its latest state.
             mcolServerStatus(nIndex) = nState
 
-            SyvaNo.CLogUtils.LogIt("MB Trading Health Update Event (Server Index: " & nIndex.ToString & ", State: " & nState.ToString & ")", SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt("MB Trading Health Update Event (Server Index: " & nIndex.ToString & ", State: " & nState.ToString & ")", SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1722,7 +1722,7 @@ Partial Public Class CMBClient
         Dim sStackTrace As String = String.Empty
 
         Try
-            SyvaNo.CLogUtils.LogIt("MB Trading critical shutdown has occurred!", SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt("MB Trading critical shutdown has occurred!", SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ' A Disconnect already in progress makes this call return at once through its guard.
             Disconnect()
@@ -1740,7 +1740,7 @@ Partial Public Class CMBClient
             ' Only a zero error code is reported as a reconnect. The logged-in flags are set by
             ' the logon handlers, not here.
             If lErrorCode = 0 Then
-                moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.QuotesReconnected, True, False)
+                moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuQuotesConnect, True, False)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -1771,7 +1771,7 @@ Partial Public Class CMBClient
 
             ' After this, MonitorConnection sees mbConnected False and queues MonitorReconnect,
             ' which restores the globals once both logon flags are set again.
-            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.QuotesDisconnected, True, False)
+            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuQuotesDisconnect, True, False)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1785,7 +1785,7 @@ Partial Public Class CMBClient
         Try
             mbQuotesLoggedIn = True
 
-            moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.QuotesLogonSucceed, True, False)
+            moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuQuotesLogon, True, False)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1797,7 +1797,7 @@ Partial Public Class CMBClient
         Dim sStackTrace As String = String.Empty
 
         Try
-            If lErrorCode = 0 Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerReconnected, True, False)
+            If lErrorCode = 0 Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, True, False)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1818,7 +1818,7 @@ Partial Public Class CMBClient
             'Kill the main global object
             TerminateGlobals()
 
-            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerDisconnected, True, False)
+            If moNotifyManager IsNot Nothing Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuDisconnect, True, False)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1876,7 +1876,7 @@ Partial Public Class CMBClient
             'Load open orders and positions
             ZenveLor.modMain.goProcess.ProcessMajor = ZenveLor.modLocalize.TL("Loading account: '%1'", oAccount.AccountName)
 
-            SyvaNo.CLogUtils.LogIt(String.Format("Loading account '{0}'", oAccount.AccountName), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("Loading account '{0}'", oAccount.AccountName), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ' Orders and positions are loaded for this account only, as each account arrives.
             LoadOrders(oMBAccount)
@@ -1884,7 +1884,7 @@ Partial Public Class CMBClient
 
             ZenveLor.modMain.goProcess.ProcessMajor = ZenveLor.modLocalize.TL("'%1' account '%2' loaded.", Broker, oMBAccount.Account)
 
-            SyvaNo.CLogUtils.LogIt(String.Format("'{0}' account '{1}' loaded.", Me.Broker, oMBAccount.Account), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("'{0}' account '{1}' loaded.", Me.Broker, oMBAccount.Account), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             'Uses the MBT order client to determine if
             'all accounts have logged in.
@@ -1909,9 +1909,9 @@ Partial Public Class CMBClient
 
             ' Balance updates for accounts not yet in mcolAccounts are ignored.
             If mcolAccounts.ContainsAccount(oMBAccount.Account) Then
-                oAccount = mcolAccounts.get_Account(oMBAccount.Account)
+                oAccount = mcolAccounts.Account(oMBAccount.Account)
                 CMBUtils.SetAccountDetails(oAccount, oMBAccount)
-                moNotifyManager.NotifyAccountEvent(Me.Broker, SyvaNo.CNotificationManager.enuAccountEvent.AccountMarginUpdated, oAccount)
+                moNotifyManager.NotifyAccountEvent(Me.Broker, SyvaNo.CNotificationManager.enuAccountEvent.enuAccountUpdated, oAccount)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -1935,9 +1935,9 @@ Partial Public Class CMBClient
                 mcolAccounts.DefaultAccount.DefaultAccount = False
             End If
 
-            mcolAccounts.get_Account(oMBAccount.Account).DefaultAccount = True
+            mcolAccounts.Account(oMBAccount.Account).DefaultAccount = True
 
-            moNotifyManager.NotifyAccountEvent(Me.Broker, SyvaNo.CNotificationManager.enuAccountEvent.AccountChanged, mcolAccounts.get_Account(oMBAccount.Account))
+            moNotifyManager.NotifyAccountEvent(Me.Broker, SyvaNo.CNotificationManager.enuAccountEvent.enuAccountDefaultChanged, mcolAccounts.Account(oMBAccount.Account))
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
             Err.Clear()
@@ -1964,7 +1964,7 @@ Partial Public Class CMBClient
             sUnderlyerSymbol = sOptionSymbol
 
             'Handle option symbols
-            If nSymbolType = ZenveLor.enuSymbolType.ST_Option Then
+            If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                 oOptionContract = New ZenveLor.COption
                 ' Option contracts are built with a unit of 100 wherever broker orders and
                 ' positions are converted.
@@ -1978,14 +1978,14 @@ Partial Public Class CMBClient
                 End If
             End If
 
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnSubmit event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnSubmit event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             'Get Symbol Data
             moOTUtility.GetSymbolInfo(sUnderlyerSymbol, Me.Country, oSymbolDef)
             ' When symbol info cannot be found the order is never tracked, so its later
             ' acknowledgements, fills, replaces and removals are ignored.
             If oSymbolDef IsNot Nothing Then
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnSubmit event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnSubmit event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                 oMBOrder = New SyvaNo.COrder
                 oMBOrder.AccountName = oMBOpenOrder.Account.Account
@@ -1998,15 +1998,15 @@ Partial Public Class CMBClient
                 oMBOrder.UnderlyerExchange = oMBOrder.Exchange
                 oMBOrder.UnderlyerSymbolType = oSymbolDef.SymbolType
                 oMBOrder.OptionContract = oOptionContract
-                oMBOrder.Periodicity = ZenveLor.enuPeriodicity.Frequencyless
+                oMBOrder.Periodicity = ZenveLor.enuPeriodicity.enuPeriodTicks
                 oMBOrder.Compression = 1
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
 
                 'Add order to the order collection
                 mcolOpenOrders.AddOrder(oMBOrder.OrderNumber, oMBOrder)
-                If oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.osReject Then
-                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderAdded, oMBOrder)
+                If oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.enuOrderRejected Then
+                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderSubmitted, oMBOrder)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2024,11 +2024,11 @@ Partial Public Class CMBClient
             If mcolOpenOrders Is Nothing Then Exit Sub
 
             If mcolOpenOrders.ContainsOrder(oMBOpenOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBOpenOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBOpenOrder.OrderNumber)
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
 
-                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderChanged, oMBOrder)
+                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderAcknowledged, oMBOrder)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -2045,13 +2045,13 @@ Partial Public Class CMBClient
             If mcolOpenOrders Is Nothing Then Exit Sub
 
             If mcolOpenOrders.ContainsOrder(oMBOpenOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBOpenOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBOpenOrder.OrderNumber)
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
                 ' The state is forced to osPartial even when this execution fills the order.
                 ' Completion, the position update and removal are left to OnHistoryAdded, and no
                 ' notification is sent here.
-                oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osPartial
+                oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuting
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -2068,10 +2068,10 @@ Partial Public Class CMBClient
             If mcolOpenOrders Is Nothing Then Exit Sub
 
             If mcolOpenOrders.ContainsOrder(oMBOpenOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBOpenOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBOpenOrder.OrderNumber)
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
-                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderReplaced, oMBOrder)
+                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oMBOrder)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -2088,10 +2088,10 @@ Partial Public Class CMBClient
             If mcolOpenOrders Is Nothing Then Exit Sub
 
             If mcolOpenOrders.ContainsOrder(oMBOpenOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBOpenOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBOpenOrder.OrderNumber)
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
-                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderReplaceRejected, oMBOrder)
+                moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderReplaceRejected, oMBOrder)
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, True)
@@ -2109,16 +2109,16 @@ Partial Public Class CMBClient
 
             'Remove if it exists
             If mcolOpenOrders.ContainsOrder(oMBOpenOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBOpenOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBOpenOrder.OrderNumber)
 
                 CMBUtils.SetOpenOrderDetails(oMBOrder, oMBOpenOrder)
 
                 'Executed and rejected orders are removed when their history event arrives.
-                If (oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.osExec) And (oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.osReject) Then
+                If (oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted) And (oMBOrder.OrderEvent <> ZenveLor.IOrder.enuOrderEvent.enuOrderRejected) Then
                     ' This removal is what WaitForOrderCancellation polls for, so a cancel counts
                     ' as successful only once the broker's remove event has been handled.
                     Me.mcolOpenOrders.RemoveOrder(oMBOrder.OrderNumber)
-                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderRemoved, oMBOrder)
+                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderRemoved, oMBOrder)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2141,20 +2141,20 @@ Partial Public Class CMBClient
             If oMBHistOrder.BuySell = 0 Then Exit Sub
 
             'Ignore any execution that is reported with an execution price of zero.
-            If CMBUtils.GetNSOrderEvent(oMBHistOrder.Event) = ZenveLor.IOrder.enuOrderEvent.osExec AndAlso oMBHistOrder.Price <= 0 Then Exit Sub
+            If CMBUtils.GetNSOrderEvent(oMBHistOrder.Event) = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted AndAlso oMBHistOrder.Price <= 0 Then Exit Sub
 
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnHistoryAdded event fired.", sSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnHistoryAdded event fired.", sSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ' Only orders already tracked from OnSubmit or LoadOrders are processed; history for
             ' an untracked order number is ignored.
             If mcolOpenOrders.ContainsOrder(oMBHistOrder.OrderNumber) Then
-                oMBOrder = mcolOpenOrders.get_Order(oMBHistOrder.OrderNumber)
+                oMBOrder = mcolOpenOrders.Order(oMBHistOrder.OrderNumber)
                 ' The state tests below read the order after it has been updated from this history
                 ' record.
                 CMBUtils.SetHisoOrderDetails(oMBOrder, oMBHistOrder)
 
-                If oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osExec Then
-                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}, {2}, {3}: MB Trading OnHistoryAdded event executed.", oMBOrder.Symbol, oMBOrder.Exchange, oMBHistOrder.Quantity, oMBHistOrder.SharesFilled), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                If oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted Then
+                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}, {2}, {3}: MB Trading OnHistoryAdded event executed.", oMBOrder.Symbol, oMBOrder.Exchange, oMBHistOrder.Quantity, oMBHistOrder.SharesFilled), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                     ' An order counts as complete only when nothing is left unfilled. A quantity
                     ' of 100 with 100 filled updates the position and removes the order. A
@@ -2162,11 +2162,11 @@ Partial Public Class CMBClient
                     ' OrderPartialExec.
                     If oMBOrder.Quantity - oMBOrder.QuantityFilled = 0 Then
                         'Update the positions
-                        oMBPositionManager = mcolOpenPositions.get_Position(oMBOrder.AccountName, oMBOrder.UnderlyerSymbol, oMBOrder.UnderlyerCountry, oMBOrder.UnderlyerExchange, oMBOrder.UnderlyerSymbolType)
+                        oMBPositionManager = mcolOpenPositions.Position(oMBOrder.AccountName, oMBOrder.UnderlyerSymbol, oMBOrder.UnderlyerCountry, oMBOrder.UnderlyerExchange, oMBOrder.UnderlyerSymbolType)
 
                         If oMBPositionManager IsNot Nothing Then
                             'Try and match the sub-position
-                            oMBSubPosition = oMBPositionManager.get_Position(oMBOrder.Symbol, oMBOrder.SymbolType)
+                            oMBSubPosition = oMBPositionManager.Position(oMBOrder.Symbol, oMBOrder.SymbolType)
                             ' An active sub-position with no entry price yet takes this fill as
                             ' its entry; any other fill is recorded as its exit. Both dates use
                             ' the local clock when the event is processed, not the broker's fill
@@ -2184,11 +2184,11 @@ Partial Public Class CMBClient
                             ' mcolHistPositions before it is removed from the open collection. The
                             ' history keeps the closed position after PositionRemoved is sent.
                             If SyvaNo.CBrokerUtils.IsPositionActive(oMBPositionManager) Then
-                                moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.PositionChanged, oMBSubPosition)
+                                moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionUpdated, oMBSubPosition)
                             Else
                                 Call SyvaNo.CBrokerUtils.AddHistPosition(oMBPositionManager, Me.mcolHistPositions, Nothing)
                                 mcolOpenPositions.RemovePosition(oMBPositionManager)
-                                moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.PositionRemoved, oMBSubPosition)
+                                moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionRemoved, oMBSubPosition)
                             End If
                         End If
 
@@ -2196,18 +2196,18 @@ Partial Public Class CMBClient
                         ' update. Listeners reacting to the order therefore already see the
                         ' updated or removed position.
                         mcolOpenOrders.RemoveOrder(oMBOrder.OrderNumber)
-                        moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderExecuted, oMBOrder)
+                        moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderExecuted, oMBOrder)
                     Else
-                        oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osPartial
-                        moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderPartialExec, oMBOrder)
+                        oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuting
+                        moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderExecuting, oMBOrder)
                     End If
-                ElseIf oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osReject Then
+                ElseIf oMBOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderRejected Then
                     ' The broker's rejection text is copied onto the order before it is removed,
                     ' so the OrderRemoved listener can show it.
                     oMBOrder.Message = oMBHistOrder.Message
 
                     Me.mcolOpenOrders.RemoveOrder(oMBOrder.OrderNumber)
-                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.OrderRemoved, oMBOrder)
+                    moNotifyManager.NotifyOrderEvent(Me.Broker, SyvaNo.CNotificationManager.enuOrderEvent.enuOrderRemoved, oMBOrder)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2233,7 +2233,7 @@ Partial Public Class CMBClient
 
             'Ignore blank positions
             If Me.IsEmptyMBPosition(oMBPosition) Then
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading - OnPositionAdded event fired, but position is empty - possible due to trading options.", oMBPosition.Symbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading - OnPositionAdded event fired, but position is empty - possible due to trading options.", oMBPosition.Symbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
             Else
                 'Ignore position of Order Manager type
                 If oMBPosition.AggregatePosition = 0 AndAlso oMBPosition.CloseableShares = 0 AndAlso oMBPosition.PendingBuyShares = 0 AndAlso oMBPosition.PendingSellShares = 0 Then Exit Sub
@@ -2247,7 +2247,7 @@ Partial Public Class CMBClient
                 nSymbolType = CMBUtils.GetSymbolType(oMBPosition.Account, oMBPosition.Symbol)
 
                 'Handle options
-                If nSymbolType = ZenveLor.enuSymbolType.ST_Option Then
+                If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                     oOptionContract = New ZenveLor.COption
                     oOptionContract.Unit = 100
                     If ((Me.ParseOptionSymbolMB(oMBPosition.Symbol, oOptionContract.Call, oOptionContract.UnderlyingSymbol, oOptionContract.ExpirationDate, oOptionContract.StrikePrice) = True)) Then
@@ -2257,22 +2257,22 @@ Partial Public Class CMBClient
                     End If
                 End If
 
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnPositionAdded event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnPositionAdded event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                 Call Me.moOTUtility.GetSymbolInfo(sUnderlyerSymbol, Me.Country, oSymbolDef)
                 If oSymbolDef IsNot Nothing Then
-                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnPositionAdded event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnPositionAdded event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                     sAccountName = oMBPosition.Account.Account
                     'Get the position manager
-                    oMBPositionManager = mcolOpenPositions.get_Position(sAccountName, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
+                    oMBPositionManager = mcolOpenPositions.Position(sAccountName, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
                     ' The manager is keyed by account and by the underlyer's symbol, country,
                     ' exchange and type, so every leg on one underlyer shares a manager.
                     If oMBPositionManager Is Nothing Then
                         oMBPositionManager = SyvaNo.CBrokerUtils.CreatePosition(sAccountName, oSymbolDef)
                         mcolOpenPositions.AddPosition(oMBPositionManager)
                     End If
-                    oMBSubPosition = oMBPositionManager.get_Position(oSymbolDef.Symbol, oSymbolDef.SymbolType)
+                    oMBSubPosition = oMBPositionManager.Position(oSymbolDef.Symbol, oSymbolDef.SymbolType)
                     ' A new sub-position takes the option symbol and contract. An existing one is
                     ' updated in place.
                     If oMBSubPosition Is Nothing Then
@@ -2289,7 +2289,7 @@ Partial Public Class CMBClient
                     moOTUtility.SetFLPositionValue(oMBSubPosition)
 
                     ' PositionAdded is sent even when an existing sub-position was only updated.
-                    moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.PositionAdded, oMBSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionAdded, oMBSubPosition)
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
@@ -2315,7 +2315,7 @@ Partial Public Class CMBClient
 
             'Ignore blank positions
             If Me.IsEmptyMBPosition(oMBPosition) Then
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading - OnPositionUpdated event fired, but position is empty - possible due to trading options.", oMBPosition.Symbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading - OnPositionUpdated event fired, but position is empty - possible due to trading options.", oMBPosition.Symbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
             Else
                 nSymbolType = CMBUtils.GetSymbolType(oMBPosition.Account, oMBPosition.Symbol)
 
@@ -2324,7 +2324,7 @@ Partial Public Class CMBClient
                 sUnderlyerSymbol = sOptionSymbol
 
                 'Handle options
-                If nSymbolType = ZenveLor.enuSymbolType.ST_Option Then
+                If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                     oOptionContract = New ZenveLor.COption
                     oOptionContract.Unit = 100
                     If ((Me.ParseOptionSymbolMB(oMBPosition.Symbol, oOptionContract.Call, oOptionContract.UnderlyingSymbol, oOptionContract.ExpirationDate, oOptionContract.StrikePrice) = True)) Then
@@ -2334,20 +2334,20 @@ Partial Public Class CMBClient
                     End If
                 End If
 
-                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnPositionUpdated event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                SyvaNo.CLogUtils.LogIt(String.Format("{0}: MB Trading OnPositionUpdated event fired.", sOptionSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                 Call Me.moOTUtility.GetSymbolInfo(sUnderlyerSymbol, Me.Country, oSymbolDef)
                 If oSymbolDef IsNot Nothing Then
-                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnPositionUpdated event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                    SyvaNo.CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading OnPositionUpdated event obtained symbol object.", oSymbolDef.Symbol, oSymbolDef.Exchange), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
                     sAccountName = oMBPosition.Account.Account
                     'Get the position manager
-                    oMBPositionManager = mcolOpenPositions.get_Position(sAccountName, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
+                    oMBPositionManager = mcolOpenPositions.Position(sAccountName, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
                     ' A missing manager sends the event down the full add path instead.
                     If oMBPositionManager IsNot Nothing Then
                         ' Here the sub-position is looked up by the option symbol and the
                         ' broker-derived type.
-                        oMBSubPosition = oMBPositionManager.get_Position(sOptionSymbol, nSymbolType)
+                        oMBSubPosition = oMBPositionManager.Position(sOptionSymbol, nSymbolType)
                         ' A new leg raises PositionAdded and then PositionChanged.
                         If oMBSubPosition Is Nothing Then
                             oMBSubPosition = SyvaNo.CBrokerUtils.CreateSubPosition(oMBPositionManager, oSymbolDef)
@@ -2355,11 +2355,11 @@ Partial Public Class CMBClient
                             oMBSubPosition.Symbol = sOptionSymbol
                             oMBSubPosition.OptionContract = oOptionContract
                             oMBPositionManager.AddPosition(oMBSubPosition)
-                            moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.PositionAdded, oMBSubPosition)
+                            moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionAdded, oMBSubPosition)
                         End If
                         CMBUtils.SetPositionDetails(oMBSubPosition, oMBPosition)
                         moOTUtility.SetFLPositionValue(oMBSubPosition)
-                        moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.PositionChanged, oMBSubPosition)
+                        moNotifyManager.NotifyPositionEvent(Me.Broker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionUpdated, oMBSubPosition)
                     Else
                         Call OnPositionAdded(oMBPosition)
                     End If
@@ -2405,7 +2405,7 @@ Partial Public Class CMBClient
             ' connected and before BrokerConnected is sent.
             moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, Me.moDataManager, Me.moAnalyzeManager, Me.moOTUtility, Me.moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
             moOTUtility.RelayBrokerConnection(True)
-            moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerConnected, True, False)
+            moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, True, False)
             Return True
         End If
     End Function
@@ -2478,7 +2478,7 @@ Partial Public Class CMBClient
         Dim sUnderlyerSymbol As String
 
         ZenveLor.modMain.goProcess.ProcessMajor = ZenveLor.modLocalize.TL("Loading orders.")
-        SyvaNo.CLogUtils.LogIt(String.Format("Loading orders."), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+        SyvaNo.CLogUtils.LogIt(String.Format("Loading orders."), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
         For Each oMBOpenOrder In Me.moMBOrderClient.OpenOrders
             ' Open orders are filtered by account, compared case-insensitively.
@@ -2490,7 +2490,7 @@ Partial Public Class CMBClient
                 sUnderlyerSymbol = sOptionSymbol
 
                 'Handle option symbols
-                If nSymbolType = ZenveLor.enuSymbolType.ST_Option Then
+                If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                     oOptionContract = New ZenveLor.COption
                     oOptionContract.Unit = 100
                     If ((Me.ParseOptionSymbolMB(oMBOpenOrder.Symbol, oOptionContract.Call, oOptionContract.UnderlyingSymbol, oOptionContract.ExpirationDate, oOptionContract.StrikePrice) = True)) Then
@@ -2536,7 +2536,7 @@ Partial Public Class CMBClient
         Dim sUnderlyerSymbol As String
 
         ZenveLor.modMain.goProcess.ProcessMajor = ZenveLor.modLocalize.TL("Loading positions.")
-        SyvaNo.CLogUtils.LogIt(String.Format("Loading positions."), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+        SyvaNo.CLogUtils.LogIt(String.Format("Loading positions."), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
         For Each oMBPosition In Me.moMBOrderClient.Positions
             If StrComp(oMBAccount.Account, oMBPosition.Account.Account, CompareMethod.Text) = 0 Then
@@ -2550,7 +2550,7 @@ Partial Public Class CMBClient
                     nSymbolType = CMBUtils.GetSymbolType(oMBPosition.Account, oMBPosition.Symbol)
 
                     'Handle options
-                    If nSymbolType = ZenveLor.enuSymbolType.ST_Option Then
+                    If nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption Then
                         oOptionContract = New ZenveLor.COption
                         oOptionContract.Unit = 100
                         If ((Me.ParseOptionSymbolMB(oMBPosition.Symbol, oOptionContract.Call, oOptionContract.UnderlyingSymbol, oOptionContract.ExpirationDate, oOptionContract.StrikePrice) = True)) Then
@@ -2564,7 +2564,7 @@ Partial Public Class CMBClient
 
                     'Get the position manager
                     If oSymbolDef IsNot Nothing Then
-                        oMBPositionManager = mcolOpenPositions.get_Position(oMBAccount.Account, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
+                        oMBPositionManager = mcolOpenPositions.Position(oMBAccount.Account, oSymbolDef.Symbol, oSymbolDef.Country, oSymbolDef.Exchange, oSymbolDef.SymbolType)
                         ' A manager created here is not in mcolOpenPositions until an active
                         ' sub-position adds it below.
                         If oMBPositionManager Is Nothing Then oMBPositionManager = SyvaNo.CBrokerUtils.CreatePosition(oMBPosition.Account.Account, oSymbolDef)
@@ -2780,7 +2780,7 @@ Partial Public Class CMBClient
         If mbQuotesLoggedIn And mbOrdersLoggedIn Then
             ' A literal is passed for sError, so any message from InitGlobals is discarded.
             mbConnected = InitGlobals("")
-            If mbConnected Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.BrokerConnected, True, False)
+            If mbConnected Then moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, True, False)
         End If
     End Sub
 
@@ -2823,14 +2823,14 @@ Partial Public Class CMBClient
 
                 ' The manager is looked up by the underlyer. When none exists the method returns
                 ' True without sending anything.
-                oPositionManager = mcolOpenPositions.get_Position(.AccountName, .UnderlyerSymbol, .UnderlyerCountry, .UnderlyerExchange, .UnderlyerSymbolType)
+                oPositionManager = mcolOpenPositions.Position(.AccountName, .UnderlyerSymbol, .UnderlyerCountry, .UnderlyerExchange, .UnderlyerSymbolType)
             End With
 
             If oPositionManager IsNot Nothing Then
                 'If SubPosition is empty then remove it from the system
                 If (oSubPosition.CloseableQuantity = 0.0) Then
                     oPositionManager.RemovePosition(oSubPosition)
-                    moNotifyManager.NotifyPositionEvent(Me.Name, SyvaNo.CNotificationManager.enuPositionEvent.PositionRemoved, oSubPosition)
+                    moNotifyManager.NotifyPositionEvent(Me.Name, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionRemoved, oSubPosition)
 
                     'Check to see if we need to remove the entire position as well
                     If (oPositionManager.NumPositions = 0) Then
@@ -2845,20 +2845,20 @@ Partial Public Class CMBClient
                     oOrder.nCompression = oSubPosition.Compression
                     ' The side follows the sign of the closeable quantity: +200 sends SellToClose
                     ' 200, and -50 sends BuyToClose 50.
-                    If oSubPosition.CloseableQuantity > 0 Then oOrder.nOrderAction = ZenveLor.IOrder.enuOrderAction.SellToClose Else oOrder.nOrderAction = ZenveLor.IOrder.enuOrderAction.BuyToClose
+                    If oSubPosition.CloseableQuantity > 0 Then oOrder.nOrderAction = ZenveLor.IOrder.enuOrderAction.enuSell Else oOrder.nOrderAction = ZenveLor.IOrder.enuOrderAction.enuCover
 
                     'Order Type
-                    oOrder.nOrderType = ZenveLor.IOrder.enuOrderType.OrdType_Market
+                    oOrder.nOrderType = ZenveLor.IOrder.enuOrderType.enuMarket
 
                     'TIF
-                    If (oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Forex) Or (oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_ForexIB) Or (oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Option) Then
+                    If (oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForex) Or (oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeForexBase) Or (oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeOption) Then
                         ' Forex and options use MKT and futures use Day. Everything else asks for
                         ' GTC, which PlaceOrder turns into Day when the route is MBTX.
-                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.TIFType_MKT
-                    ElseIf oSubPosition.SymbolType = ZenveLor.enuSymbolType.ST_Futures Then
-                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.TIFType_Day
+                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuDayPlus
+                    ElseIf oSubPosition.SymbolType = ZenveLor.enuSymbolType.enuSymbolTypeFuture Then
+                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuDay
                     Else
-                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.TIFType_GTC
+                        oOrder.nOrderTIF = ZenveLor.IOrder.enuTimeInForce.enuGTC
                     End If
 
                     ' Closing orders always use the platform's default route name, which
@@ -2911,7 +2911,7 @@ Partial Public Class CMBClient
 
             ZenveLor.modMain.goMouse.Busy()
 
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Entering WaitOrderComplete.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Entering WaitOrderComplete.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
 
             ZenveLor.modMain.goProcess.ProcessMajor = oOrderDetails.sSymbol & ": Waiting for order to execute..."
 
@@ -2923,7 +2923,7 @@ Partial Public Class CMBClient
                     If swWaitOrderComplete.Elapsed.TotalSeconds > nTimeout Then
                         ZenveLor.modMain.goProcess.ProcessMajor = oOrderDetails.sSymbol & ": Order execution timeout"
 
-                        SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete timeout.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                        SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete timeout.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                         Return False
                     End If
 
@@ -2938,11 +2938,11 @@ Partial Public Class CMBClient
                         ' A missing or empty match is logged and checked again after a one-second
                         ' pause, until the timeout.
                         If aoOrderList Is Nothing Then
-                            SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete error. Open orders not found for the given symbol.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                            SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete error. Open orders not found for the given symbol.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                             System.Windows.Forms.Application.DoEvents()
                             Threading.Thread.Sleep(1000)
                         ElseIf aoOrderList.Count = 0 Then
-                            SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete error. Open orders collection is empty.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                            SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete error. Open orders collection is empty.", oOrderDetails.sSymbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                             System.Windows.Forms.Application.DoEvents()
                             Threading.Thread.Sleep(1000)
                         Else
@@ -2954,23 +2954,23 @@ Partial Public Class CMBClient
                                 ' A single order still open, pending or queued keeps the wait
                                 ' going. Partial or executed counts as finished, and any other
                                 ' state counts as finished with an error.
-                                If (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osOpen) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osPendIn) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osPendOut) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osQueue) Then
+                                If (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderSubmitted) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderPendingCancel) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderEnter) Then
                                     bOrderProcessDone = False
                                     Exit For
-                                ElseIf (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osPartial) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.osExec) Then
+                                ElseIf (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuting) OrElse (oOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted) Then
                                     ZenveLor.modMain.goProcess.ProcessMajor = oOrder.Symbol & ": Order executed."
-                                    SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete - order successfully executed.", oOrder.Symbol), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                                    SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete - order successfully executed.", oOrder.Symbol), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                                 Else
                                     bOrderErrors = True
                                     ZenveLor.modMain.goProcess.ProcessMajor = oOrder.Symbol & ": Order error - " & oOrder.OrderEvent.ToString.Substring(3)
-                                    SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete - order error, OrderEvent={1}.", oOrder.Symbol, oOrder.OrderEvent), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                                    SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete - order error, OrderEvent={1}.", oOrder.Symbol, oOrder.OrderEvent), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                                 End If
                                 sWaitingSymbols = sWaitingSymbols & " " & oOrder.Symbol
                             Next
 
                             'If there are no open orders or the open orders have been executed then we are done.
                             If bOrderProcessDone Then
-                                SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete done, OrderErrors={1}.", sWaitingSymbols, bOrderErrors), SyvaNo.CLogUtils.enuLogFrequency.OneTime)
+                                SyvaNo.CLogUtils.LogIt(String.Format("{0}: WaitOrderComplete done, OrderErrors={1}.", sWaitingSymbols, bOrderErrors), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                                 Exit Do
                             Else
                                 System.Windows.Forms.Application.DoEvents()

@@ -122,7 +122,7 @@ Friend Class CMBUtils
         End If
         oAccount.AccountName = oMBAccount.Account
         oAccount.AccountNumber = oMBAccount.SemiDelimited
-        oAccount.AccountType = IIf(oMBAccount.IsDemoAccount, ZenveLor.IAccount.enuAccountType.AccountDemo, ZenveLor.IAccount.enuAccountType.AccountLive)
+        oAccount.AccountType = IIf(oMBAccount.IsDemoAccount, ZenveLor.IAccount.enuAccountType.enuPaperLive, ZenveLor.IAccount.enuAccountType.enuLive)
         oAccount.PermedForEquities = oMBAccount.PermedForEquities
         oAccount.PermedForForex = oMBAccount.PermedForForex
         oAccount.PermedForFutures = oMBAccount.PermedForFutures
@@ -178,7 +178,7 @@ Friend Class CMBUtils
 
         ' This runs only for orders still in the open list, so a rejected replace leaves the
         ' original order working. It is reported as live instead of as a rejection.
-        If oOpenOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.OrderReplaceRejected Then oOpenOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.OrderLive
+        If oOpenOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderReplaceRejected Then oOpenOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderLive
     End Sub
 
     ''' <summary>
@@ -229,7 +229,7 @@ Friend Class CMBUtils
 
         ' Only an executed record carries a fill price. Other events leave ExecutionPrice
         ' untouched.
-        If oHistOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.OrderExecuted Then
+        If oHistOrder.OrderEvent = ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted Then
             oHistOrder.ExecutionPrice = oMBHistOrder.Price
         End If
 
@@ -244,7 +244,7 @@ Friend Class CMBUtils
         oPosition.CloseableQuantity = oMBPosition.CloseableShares
         ' always log when closeable quantity is zero for futures (this likely means we can't close)
         If oMBPosition.Symbol.StartsWith("+") AndAlso oPosition.CloseableQuantity = 0 AndAlso oPosition.AggregateQuantity <> 0 Then
-            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Closeable quantity is zero, setting to aggregate quantity from MB position ({1}).", oPosition.Symbol, oMBPosition.AggregatePosition), SyvaNo.CLogUtils.enuLogFrequency.LogAlways)
+            SyvaNo.CLogUtils.LogIt(String.Format("{0}: Closeable quantity is zero, setting to aggregate quantity from MB position ({1}).", oPosition.Symbol, oMBPosition.AggregatePosition), SyvaNo.CLogUtils.enuLogFrequency.enuHigh)
             oPosition.CloseableQuantity = oMBPosition.AggregatePosition
         End If
         oPosition.PendingBuyQuantity = oMBPosition.PendingBuyShares
@@ -285,15 +285,15 @@ Friend Class CMBUtils
     ''' "+" symbol containing "/" is a futures option.
     ''' </summary>
     Friend Shared Function GetSymbolType(ByVal oMBTAccount As MBTORDERSLib.MbtAccount, ByVal sMBSymbol As String) As ZenveLor.enuSymbolType
-        If oMBTAccount.PermedForForex Then Return ZenveLor.enuSymbolType.SymbolTypeForex
+        If oMBTAccount.PermedForForex Then Return ZenveLor.enuSymbolType.enuSymbolTypeForex
         If sMBSymbol Is Nothing OrElse sMBSymbol.Length = 0 Then
             Return CType(-1, ZenveLor.enuSymbolType)
         ElseIf InStr(sMBSymbol, "/", CompareMethod.Text) > 0 Then
-            Return ZenveLor.enuSymbolType.SymbolTypeFuturesOption
+            Return ZenveLor.enuSymbolType.enuSymbolTypeFutureOption
         ElseIf sMBSymbol.StartsWith("+") Then
-            Return ZenveLor.enuSymbolType.SymbolTypeFutures
+            Return ZenveLor.enuSymbolType.enuSymbolTypeFuture
         Else
-            Return ZenveLor.enuSymbolType.SymbolTypeEquity   ' handles every other case currently
+            Return ZenveLor.enuSymbolType.enuSymbolTypeStock   ' handles every other case currently
         End If
     End Function
 
@@ -304,13 +304,13 @@ Friend Class CMBUtils
     ''' </summary>
     Friend Shared Function GetQuoteSymbolType(ByVal sExchange As String, ByVal sMBSymbol As String) As ZenveLor.enuSymbolType
         If sExchange IsNot Nothing AndAlso InStr(sExchange, "Forex", CompareMethod.Text) > 0 Then
-            Return ZenveLor.enuSymbolType.SymbolTypeForex
+            Return ZenveLor.enuSymbolType.enuSymbolTypeForex
         ElseIf sMBSymbol Is Nothing OrElse sMBSymbol.Length = 0 Then
             Return CType(-1, ZenveLor.enuSymbolType)
         ElseIf InStr(sMBSymbol, "/", CompareMethod.Text) > 0 Then
-            Return ZenveLor.enuSymbolType.SymbolTypeFuturesOption
+            Return ZenveLor.enuSymbolType.enuSymbolTypeFutureOption
         Else
-            Return ZenveLor.enuSymbolType.SymbolTypeEquity   ' handles every other case currently
+            Return ZenveLor.enuSymbolType.enuSymbolTypeStock   ' handles every other case currently
         End If
     End Function
 
@@ -328,11 +328,11 @@ Friend Class CMBUtils
     Friend Shared Function GetNSOrderAction(ByVal nOrderAction As Integer, ByVal nShares As Integer) As ZenveLor.IOrder.enuOrderAction
         Select Case nOrderAction
             Case VALUE_BUY
-                If nShares >= 0 Then Return ZenveLor.IOrder.enuOrderAction.OrderActionBuy Else Return ZenveLor.IOrder.enuOrderAction.OrderActionBuyToClose
+                If nShares >= 0 Then Return ZenveLor.IOrder.enuOrderAction.enuBuy Else Return ZenveLor.IOrder.enuOrderAction.enuCover
             Case VALUE_SELL
-                Return ZenveLor.IOrder.enuOrderAction.OrderActionSell
+                Return ZenveLor.IOrder.enuOrderAction.enuSell
             Case VALUE_SELLSHT
-                Return ZenveLor.IOrder.enuOrderAction.OrderActionSellShort
+                Return ZenveLor.IOrder.enuOrderAction.enuSellShort
         End Select
     End Function
 
@@ -344,71 +344,71 @@ Friend Class CMBUtils
     Friend Shared Function GetNSOrderType(ByVal nOrderType As Integer) As ZenveLor.IOrder.enuOrderType
         Select Case nOrderType
             Case VALUE_AON
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeAllOrNone
+                Return ZenveLor.IOrder.enuOrderType.enuAON
             Case VALUE_COND_ORD_LMT
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeConditionalOrderLimit
+                Return ZenveLor.IOrder.enuOrderType.enuCondOrdLimit
             Case VALUE_COND_ORD_MKT
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeConditionalOrderMarket
+                Return ZenveLor.IOrder.enuOrderType.enuCondOrdMarket
             Case VALUE_DISCRETIONARY
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeDiscretionary
+                Return ZenveLor.IOrder.enuOrderType.enuDiscretionary
             Case VALUE_HIDDEN
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeHidden
+                Return ZenveLor.IOrder.enuOrderType.enuHidden
             Case VALUE_LIMIT
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeLimit
+                Return ZenveLor.IOrder.enuOrderType.enuLimit
             Case VALUE_LIMIT_CLOSE
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeLimitClose
+                Return ZenveLor.IOrder.enuOrderType.enuLimitClose
             Case VALUE_LIMIT_OPEN
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeLimitOpen
+                Return ZenveLor.IOrder.enuOrderType.enuLimitOpen
             Case VALUE_LIMIT_TRAIL
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeTrailLimit
+                Return ZenveLor.IOrder.enuOrderType.enuLimitTrail
             Case VALUE_LIMIT_TTO
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeLimitTTO
+                Return ZenveLor.IOrder.enuOrderType.enuLimitTTO
             Case VALUE_MARKET
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeMarket
+                Return ZenveLor.IOrder.enuOrderType.enuMarket
             Case VALUE_MARKET_CLOSE
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeMarketClose
+                Return ZenveLor.IOrder.enuOrderType.enuMarketClose
             Case VALUE_MARKET_OPEN
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeMarketOpen
+                Return ZenveLor.IOrder.enuOrderType.enuMarketOpen
             Case VALUE_MARKET_TRAIL
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeTrailMarket
+                Return ZenveLor.IOrder.enuOrderType.enuMarketTrail
             Case VALUE_MARKET_TTO
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeLimitTTO
+                Return ZenveLor.IOrder.enuOrderType.enuLimitTTO
             Case VALUE_NORMAL
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeNormal
+                Return ZenveLor.IOrder.enuOrderType.enuNormal
             Case VALUE_NOW
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeNow
+                Return ZenveLor.IOrder.enuOrderType.enuNOW
             Case VALUE_PART
-                Return ZenveLor.IOrder.enuOrderType.OrderTypePart
+                Return ZenveLor.IOrder.enuOrderType.enuPartial
             Case VALUE_PNP
-                Return ZenveLor.IOrder.enuOrderType.OrderTypePNP
+                Return ZenveLor.IOrder.enuOrderType.enuPNP
             Case VALUE_RESERVE
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeReserve
+                Return ZenveLor.IOrder.enuOrderType.enuReserve
             Case VALUE_RSV_DISC
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeReserveDiscretionary
+                Return ZenveLor.IOrder.enuOrderType.enuReserveDisc
             Case VALUE_RSV_TTO
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeReserveTTO
+                Return ZenveLor.IOrder.enuOrderType.enuReserveTTO
             Case VALUE_RSV_PEGGED
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeReserveTTO
+                Return ZenveLor.IOrder.enuOrderType.enuReserveTTO
             Case VALUE_STOP_LIMIT
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopLimit
+                Return ZenveLor.IOrder.enuOrderType.enuStopLimit
             Case VALUE_LIMIT_STOPMKT
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopLimit
+                Return ZenveLor.IOrder.enuOrderType.enuStopLimit
             Case VALUE_STOP_MARKET
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopMarket
+                Return ZenveLor.IOrder.enuOrderType.enuStopMarket
             Case VALUE_STOP_TTO
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopTTO
+                Return ZenveLor.IOrder.enuOrderType.enuStopTTO
             Case VALUE_STOPLMT_TTO
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopTTO
+                Return ZenveLor.IOrder.enuOrderType.enuStopTTO
             Case VALUE_STOP_TRAIL
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeStopTrail
+                Return ZenveLor.IOrder.enuOrderType.enuStopTrail
             Case VALUE_THRU
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeThru
+                Return ZenveLor.IOrder.enuOrderType.enuThru
             Case VALUE_TRAILING_STOP
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeTrailingStop
+                Return ZenveLor.IOrder.enuOrderType.enuTrailingStop
             Case VALUE_TTO_ORDER
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeTTO
+                Return ZenveLor.IOrder.enuOrderType.enuTTOOrder
             Case VALUE_NONE
-                Return ZenveLor.IOrder.enuOrderType.OrderTypeNone
+                Return ZenveLor.IOrder.enuOrderType.enuNoOrder
         End Select
     End Function
 
@@ -418,17 +418,17 @@ Friend Class CMBUtils
     Friend Shared Function GetNSTimeInForce(ByVal nTIF As Integer) As ZenveLor.IOrder.enuTimeInForce
         Select Case nTIF
             Case VALUE_DAY
-                Return ZenveLor.IOrder.enuTimeInForce.TIFDay
+                Return ZenveLor.IOrder.enuTimeInForce.enuDay
             Case VALUE_DAYNB
-                Return ZenveLor.IOrder.enuTimeInForce.TIFDayNB
+                Return ZenveLor.IOrder.enuTimeInForce.enuDayNB
             Case VALUE_DAYPLUS
-                Return ZenveLor.IOrder.enuTimeInForce.TIFDayPlus
+                Return ZenveLor.IOrder.enuTimeInForce.enuDayPlus
             Case VALUE_GTC
-                Return ZenveLor.IOrder.enuTimeInForce.TIFGTC
+                Return ZenveLor.IOrder.enuTimeInForce.enuGTC
             Case VALUE_IOC
-                Return ZenveLor.IOrder.enuTimeInForce.TIFIOC
+                Return ZenveLor.IOrder.enuTimeInForce.enuIOC
             Case VALUE_NONE
-                Return ZenveLor.IOrder.enuTimeInForce.TIFNone
+                Return ZenveLor.IOrder.enuTimeInForce.enuNone
         End Select
     End Function
 
@@ -450,13 +450,13 @@ Friend Class CMBUtils
     ''' </summary>
     Friend Shared Function GetMBOrderAction(ByVal nOrderAction As ZenveLor.IOrder.enuOrderAction) As Integer
         Select Case nOrderAction
-            Case ZenveLor.IOrder.enuOrderAction.OrderActionBuy
+            Case ZenveLor.IOrder.enuOrderAction.enuBuy
                 Return VALUE_BUY
-            Case ZenveLor.IOrder.enuOrderAction.OrderActionSell
+            Case ZenveLor.IOrder.enuOrderAction.enuSell
                 Return VALUE_SELL
-            Case ZenveLor.IOrder.enuOrderAction.OrderActionSellShort
+            Case ZenveLor.IOrder.enuOrderAction.enuSellShort
                 Return VALUE_SELLSHT
-            Case ZenveLor.IOrder.enuOrderAction.OrderActionBuyToClose
+            Case ZenveLor.IOrder.enuOrderAction.enuCover
                 Return VALUE_BUY
         End Select
     End Function
@@ -466,69 +466,69 @@ Friend Class CMBUtils
     ''' </summary>
     Friend Shared Function GetMBOrderType(ByVal nOrderType As ZenveLor.IOrder.enuOrderType) As Integer
         Select Case nOrderType
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeAllOrNone
+            Case ZenveLor.IOrder.enuOrderType.enuAON
                 Return VALUE_AON
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeConditionalOrderLimit
+            Case ZenveLor.IOrder.enuOrderType.enuCondOrdLimit
                 Return VALUE_COND_ORD_LMT
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeConditionalOrderMarket
+            Case ZenveLor.IOrder.enuOrderType.enuCondOrdMarket
                 Return VALUE_COND_ORD_MKT
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeDiscretionary
+            Case ZenveLor.IOrder.enuOrderType.enuDiscretionary
                 Return VALUE_DISCRETIONARY
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeHidden
+            Case ZenveLor.IOrder.enuOrderType.enuHidden
                 Return VALUE_HIDDEN
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeLimit
+            Case ZenveLor.IOrder.enuOrderType.enuLimit
                 Return VALUE_LIMIT
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeLimitClose
+            Case ZenveLor.IOrder.enuOrderType.enuLimitClose
                 Return VALUE_LIMIT_CLOSE
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeLimitOpen
+            Case ZenveLor.IOrder.enuOrderType.enuLimitOpen
                 Return VALUE_LIMIT_OPEN
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeTrailLimit
+            Case ZenveLor.IOrder.enuOrderType.enuLimitTrail
                 Return VALUE_LIMIT_TRAIL
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeLimitTTO
+            Case ZenveLor.IOrder.enuOrderType.enuLimitTTO
                 Return VALUE_LIMIT_TTO
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeMarket
+            Case ZenveLor.IOrder.enuOrderType.enuMarket
                 Return VALUE_MARKET
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeMarketClose
+            Case ZenveLor.IOrder.enuOrderType.enuMarketClose
                 Return VALUE_MARKET_CLOSE
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeMarketOpen
+            Case ZenveLor.IOrder.enuOrderType.enuMarketOpen
                 Return VALUE_MARKET_OPEN
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeTrailMarket
+            Case ZenveLor.IOrder.enuOrderType.enuMarketTrail
                 Return VALUE_MARKET_TRAIL
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeMarketTTO
+            Case ZenveLor.IOrder.enuOrderType.enuMarketTTO
                 Return VALUE_MARKET_TTO
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeNormal
+            Case ZenveLor.IOrder.enuOrderType.enuNormal
                 Return VALUE_NORMAL
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeNow
+            Case ZenveLor.IOrder.enuOrderType.enuNOW
                 Return VALUE_NOW
-            Case ZenveLor.IOrder.enuOrderType.OrderTypePart
+            Case ZenveLor.IOrder.enuOrderType.enuPartial
                 Return VALUE_PART
-            Case ZenveLor.IOrder.enuOrderType.OrderTypePNP
+            Case ZenveLor.IOrder.enuOrderType.enuPNP
                 Return VALUE_PNP
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeReserve
+            Case ZenveLor.IOrder.enuOrderType.enuReserve
                 Return VALUE_RESERVE
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeReserveDiscretionary
+            Case ZenveLor.IOrder.enuOrderType.enuReserveDisc
                 Return VALUE_RSV_DISC
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeReserveTTO
+            Case ZenveLor.IOrder.enuOrderType.enuReserveTTO
                 Return VALUE_RSV_TTO
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeReservePegged
+            Case ZenveLor.IOrder.enuOrderType.enuReservePEG
                 Return VALUE_RSV_PEGGED
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeStopLimit
+            Case ZenveLor.IOrder.enuOrderType.enuStopLimit
                 Return VALUE_STOP_LIMIT
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeStopMarket
+            Case ZenveLor.IOrder.enuOrderType.enuStopMarket
                 Return VALUE_STOP_MARKET
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeStopTTO
+            Case ZenveLor.IOrder.enuOrderType.enuStopTTO
                 Return VALUE_STOP_TTO
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeStopLimitTTO
+            Case ZenveLor.IOrder.enuOrderType.enuStopLimitTTO
                 Return VALUE_STOPLMT_TTO
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeStopTrail
+            Case ZenveLor.IOrder.enuOrderType.enuStopTrail
                 Return VALUE_STOP_TRAIL
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeThru
+            Case ZenveLor.IOrder.enuOrderType.enuThru
                 Return VALUE_THRU
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeTrailingStop
+            Case ZenveLor.IOrder.enuOrderType.enuTrailingStop
                 Return VALUE_TRAILING_STOP
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeTTO
+            Case ZenveLor.IOrder.enuOrderType.enuTTOOrder
                 Return VALUE_TTO_ORDER
-            Case ZenveLor.IOrder.enuOrderType.OrderTypeNone
+            Case ZenveLor.IOrder.enuOrderType.enuNoOrder
                 Return VALUE_NONE
         End Select
     End Function
@@ -543,39 +543,39 @@ Friend Class CMBUtils
     Friend Shared Function GetNSOrderEvent(ByVal sEvent As String) As ZenveLor.IOrder.enuOrderEvent
         Select Case True
             Case CBool(StrComp(sEvent, ORDER_EVENT_ACK, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderAcknowledged
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
             Case CBool(StrComp(sEvent, ORDER_EVENT_ACCEPTED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderAcknowledged
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
             Case CBool(StrComp(sEvent, ORDER_EVENT_SESSION_OPEN, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderAcknowledged
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
             Case CBool(StrComp(sEvent, ORDER_EVENT_SUSPENDED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderAcknowledged
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
             Case CBool(StrComp(sEvent, ORDER_EVENT_CANCELLED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderCancelled
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
             Case CBool(StrComp(sEvent, ORDER_EVENT_ORDER_CANCELLED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderCancelled
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
             Case CBool(StrComp(sEvent, ORDER_EVENT_CANCEL, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderCancelled
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
             Case CBool(StrComp(sEvent, ORDER_EVENT_EXECUTED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderExecuted
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted
             Case CBool(StrComp(sEvent, ORDER_EVENT_LIVE, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderLive
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderLive
             Case CBool(StrComp(sEvent, ORDER_EVENT_REJECTED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderRejected
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderRejected
             Case CBool(StrComp(sEvent, ORDER_EVENT_CANCEL_REJECTED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderCancelReject
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderCancelRejected
             Case CBool(StrComp(sEvent, ORDER_EVENT_ENTER, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderPending
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderEnter
             Case CBool(StrComp(sEvent, ORDER_EVENT_SESSION_CLOSED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderRejected
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderRejected
             Case CBool(StrComp(sEvent, ORDER_EVENT_PRICE_UPDATE, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderPriceUpdate
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderPriceUpdate
             Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACE, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderReplace
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplacePlaced
             Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACED, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderReplace
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplacePlaced
             Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACE_REJECT, CompareMethod.Text) = 0)
-                Return ZenveLor.IOrder.enuOrderEvent.OrderReplaceRejected
+                Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplaceRejected
         End Select
     End Function
 
@@ -591,17 +591,17 @@ Friend Class CMBUtils
     ''' </summary>
     Friend Shared Function GetMBTimeInForce(ByVal nTIF As ZenveLor.IOrder.enuTimeInForce) As Integer
         Select Case nTIF
-            Case ZenveLor.IOrder.enuTimeInForce.TIFDay
+            Case ZenveLor.IOrder.enuTimeInForce.enuDay
                 Return VALUE_DAY
-            Case ZenveLor.IOrder.enuTimeInForce.TIFDayNB
+            Case ZenveLor.IOrder.enuTimeInForce.enuDayNB
                 Return VALUE_DAYNB
-            Case ZenveLor.IOrder.enuTimeInForce.TIFDayPlus
+            Case ZenveLor.IOrder.enuTimeInForce.enuDayPlus
                 Return VALUE_DAYPLUS
-            Case ZenveLor.IOrder.enuTimeInForce.TIFGTC
+            Case ZenveLor.IOrder.enuTimeInForce.enuGTC
                 Return VALUE_GTC
-            Case ZenveLor.IOrder.enuTimeInForce.TIFIOC
+            Case ZenveLor.IOrder.enuTimeInForce.enuIOC
                 Return VALUE_IOC
-            Case ZenveLor.IOrder.enuTimeInForce.TIFNone
+            Case ZenveLor.IOrder.enuTimeInForce.enuNone
                 Return VALUE_NONE
         End Select
     End Function

@@ -60,7 +60,7 @@ Partial Friend Class frmMBManager
         Try
             ' In KnownAccounts mode InitForShow already fitted the form to the main window, so
             ' the stored position and the always-on-top setting are not applied.
-            If (mnCurrentMode <> ZenveLor.enuMode.KnownAccounts) Then
+            If (mnCurrentMode <> ZenveLor.enuMode.TRADES_MODE) Then
                 Dim oIni As VelnoMex.CIni
 
                 oIni = New VelnoMex.CIni(BrokerageDBPath(), INITableName())
@@ -203,7 +203,7 @@ Partial Friend Class frmMBManager
 
     Friend Sub InitForShow(ByVal nMode As ZenveLor.enuMode, ByVal oMainWindow As ZenveLor.IWindowInfo)
         Select Case nMode
-            Case ZenveLor.enuMode.KnownAccounts
+            Case ZenveLor.enuMode.TRADES_MODE
                 tpAccounts.Text = TL("Account")
                 tpOpenOrders.Text = TL("Orders")
                 tpOrderHistory.Text = TL("History")

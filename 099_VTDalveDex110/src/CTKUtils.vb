@@ -4,12 +4,12 @@ Imports VelnoMex
 Public Class CTKUtils
 
     ''' <summary>
-    ''' Resolved once when the class is first used and shared by every call. The Windows zone id
-    ''' covers both standard and daylight time, so conversions follow the Eastern clock all
-    ''' year.
+    ''' Resolved once when the class is first used and shared by every call. The zone (the IANA id
+    ''' of US Eastern time) covers both standard and daylight time, so conversions follow the
+    ''' Eastern clock all year.
     ''' </summary>
     Private Shared moESTTimeZone As TimeZoneInfo =
-       TimeZoneInfo.FindSystemTimeZoneById("Eastern Standard Time")
+       TimeZoneInfo.FindSystemTimeZoneById("America/New_York")
 
     ''' <summary>
     ''' Builds "Symbol;SecurityType;TradeDate" from the transaction detail. Two transactions
@@ -41,8 +41,8 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nSymbolType
-                Case enuSymbolType.O : SymbolTypeToString = "OPT"
-                Case enuSymbolType.E : SymbolTypeToString = "CS"
+                Case enuSymbolType.enuSymbolTypeOption : SymbolTypeToString = "OPT"
+                Case enuSymbolType.enuSymbolTypeStock : SymbolTypeToString = "CS"
                 ' "CS" is not matched by SymbolTypeFromString, but it falls to that function's
                 ' default of E, so E round-trips and other types come back as E.
                 Case Else : SymbolTypeToString = "CS"
@@ -65,11 +65,11 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case True
-                Case StrComp(sSecurityType, "FUT", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.Future
-                Case StrComp(sSecurityType, "OPT", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.O
-                Case StrComp(sSecurityType, "Equity", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.E
+                Case StrComp(sSecurityType, "FUT", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.enuSymbolTypeFuture
+                Case StrComp(sSecurityType, "OPT", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.enuSymbolTypeOption
+                Case StrComp(sSecurityType, "Equity", CompareMethod.Text) = 0 : SymbolTypeFromString = enuSymbolType.enuSymbolTypeStock
                 Case Else
-                    SymbolTypeFromString = enuSymbolType.E
+                    SymbolTypeFromString = enuSymbolType.enuSymbolTypeStock
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
                                                                      sNativeExInfo)
@@ -89,10 +89,10 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nOrderAction
-                Case IOrder.enuOrderAction.Buy : OrderActionToString = "BUY"
-                Case IOrder.enuOrderAction.Cover : OrderActionToString = "COVER"
-                Case IOrder.enuOrderAction.Sell : OrderActionToString = "SELL"
-                Case IOrder.enuOrderAction.Short : OrderActionToString = "SHORT"
+                Case IOrder.enuOrderAction.enuBuy : OrderActionToString = "BUY"
+                Case IOrder.enuOrderAction.enuCover : OrderActionToString = "COVER"
+                Case IOrder.enuOrderAction.enuSell : OrderActionToString = "SELL"
+                Case IOrder.enuOrderAction.enuSellShort : OrderActionToString = "SHORT"
                 Case Else : OrderActionToString = ""
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -114,10 +114,10 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nOrderAction
-                Case IOrder.enuOrderAction.Buy : OrderActionToInt = 1
-                Case IOrder.enuOrderAction.Cover : OrderActionToInt = 1
-                Case IOrder.enuOrderAction.Sell : OrderActionToInt = 2
-                Case IOrder.enuOrderAction.Short : OrderActionToInt = 5
+                Case IOrder.enuOrderAction.enuBuy : OrderActionToInt = 1
+                Case IOrder.enuOrderAction.enuCover : OrderActionToInt = 1
+                Case IOrder.enuOrderAction.enuSell : OrderActionToInt = 2
+                Case IOrder.enuOrderAction.enuSellShort : OrderActionToInt = 5
                 Case Else : OrderActionToInt = 1
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -222,9 +222,9 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nSide
-                Case 1 : OrderActionFromSide = IOrder.enuOrderAction.Buy
-                Case 2 : OrderActionFromSide = IOrder.enuOrderAction.Sell
-                Case 5 : OrderActionFromSide = IOrder.enuOrderAction.Short
+                Case 1 : OrderActionFromSide = IOrder.enuOrderAction.enuBuy
+                Case 2 : OrderActionFromSide = IOrder.enuOrderAction.enuSell
+                Case 5 : OrderActionFromSide = IOrder.enuOrderAction.enuSellShort
                 Case Else : OrderActionFromSide = Nothing
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -245,10 +245,10 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case True
-                Case StrComp(sOrderDirection, "BUY", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.Buy
-                Case StrComp(sOrderDirection, "COVER", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.Cover
-                Case StrComp(sOrderDirection, "SELL", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.Sell
-                Case StrComp(sOrderDirection, "SHORT", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.Short
+                Case StrComp(sOrderDirection, "BUY", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.enuBuy
+                Case StrComp(sOrderDirection, "COVER", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.enuCover
+                Case StrComp(sOrderDirection, "SELL", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.enuSell
+                Case StrComp(sOrderDirection, "SHORT", CompareMethod.Text) = 0 : OrderActionFromString = IOrder.enuOrderAction.enuSellShort
                 Case Else : OrderActionFromString = Nothing
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -270,11 +270,11 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nOrderType
-                Case IOrder.enuOrderType.Market : OrderTypeToChar = "1"c
-                Case IOrder.enuOrderType.Limit : OrderTypeToChar = "2"c
-                Case IOrder.enuOrderType.StopMarket : OrderTypeToChar = "3"c
-                Case IOrder.enuOrderType.StopLimit : OrderTypeToChar = "4"c
-                Case IOrder.enuOrderType.PegToMkt : OrderTypeToChar = "P"c
+                Case IOrder.enuOrderType.enuMarket : OrderTypeToChar = "1"c
+                Case IOrder.enuOrderType.enuLimit : OrderTypeToChar = "2"c
+                Case IOrder.enuOrderType.enuStopMarket : OrderTypeToChar = "3"c
+                Case IOrder.enuOrderType.enuStopLimit : OrderTypeToChar = "4"c
+                Case IOrder.enuOrderType.enuReservePEG : OrderTypeToChar = "P"c
                 Case Else : OrderTypeToChar = " "c
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -295,11 +295,11 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case True
-                Case StrComp(sOrderType, "1", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.Market
-                Case StrComp(sOrderType, "2", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.Limit
-                Case StrComp(sOrderType, "3", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.StopMarket
-                Case StrComp(sOrderType, "4", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.StopLimit
-                Case StrComp(sOrderType, "P", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.PegToMkt
+                Case StrComp(sOrderType, "1", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.enuMarket
+                Case StrComp(sOrderType, "2", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.enuLimit
+                Case StrComp(sOrderType, "3", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.enuStopMarket
+                Case StrComp(sOrderType, "4", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.enuStopLimit
+                Case StrComp(sOrderType, "P", CompareMethod.Text) = 0 : OrderTypeFromChar = IOrder.enuOrderType.enuReservePEG
                 ' Unlike OrderTypeFromString, an unknown code gives the zero value here, not
                 ' Market.
                 Case Else : OrderTypeFromChar = Nothing
@@ -323,8 +323,8 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case nOrderTIF
-                Case IOrder.enuTimeInForce.fDAY : OrderTIFToChar = "0"c
-                Case IOrder.enuTimeInForce.fGTC : OrderTIFToChar = "1"c
+                Case IOrder.enuTimeInForce.enuDay : OrderTIFToChar = "0"c
+                Case IOrder.enuTimeInForce.enuGTC : OrderTIFToChar = "1"c
                 Case Else : OrderTIFToChar = " "c
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -342,9 +342,9 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case True
-                Case StrComp(sOrderTIF, "0", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.fDAY
-                Case StrComp(sOrderTIF, "1", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.fGTC
-                Case StrComp(sOrderTIF, "2", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.fGTD
+                Case StrComp(sOrderTIF, "0", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.enuDay
+                Case StrComp(sOrderTIF, "1", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.enuGTC
+                Case StrComp(sOrderTIF, "2", CompareMethod.Text) = 0 : OrderTIFFromString = IOrder.enuTimeInForce.enuGTD
                 Case Else : OrderTIFFromString = Nothing
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -369,18 +369,18 @@ Public Class CTKUtils
             Select Case True
                 ' StrComp equality does not depend on argument order, so putting the literal
                 ' first behaves the same as in the other parsers.
-                Case StrComp("0", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Received_New
-                Case StrComp("1", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Sent_NewBooked
-                Case StrComp("2", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Accepted_NewAccepted
-                Case StrComp("4", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Filled
-                Case StrComp("6", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Filled_Partial
-                Case StrComp("7", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Filled
-                Case StrComp("8", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Canceled
-                Case StrComp("9", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Received_New
-                Case StrComp("A", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Submitted
-                Case StrComp("C", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Expired
-                Case StrComp("E", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.PendingCancel
-                Case StrComp("S", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.Rejected
+                Case StrComp("0", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderEnter
+                Case StrComp("1", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderLive
+                Case StrComp("2", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderAcknowleged
+                Case StrComp("4", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuted
+                Case StrComp("6", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuting
+                Case StrComp("7", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderExecuted
+                Case StrComp("8", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderCanceled
+                Case StrComp("9", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderEnter
+                Case StrComp("A", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderSubmitted
+                Case StrComp("C", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderExpired
+                Case StrComp("E", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderPendingCancel
+                Case StrComp("S", sOrderStatus, CompareMethod.Text) = 0 : OrderEventFromString = IOrder.enuOrderEvent.enuOrderRejected
                 Case Else : OrderEventFromString = Nothing
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
@@ -401,13 +401,13 @@ Public Class CTKUtils
         Dim sNativeExInfo As String = System.String.Empty
         Try
             Select Case True
-                Case StrComp("1", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.Market
-                Case StrComp("2", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.Limit
-                Case StrComp("3", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.StopMarket
-                Case StrComp("4", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.StopLimit
-                Case StrComp("P", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.PegToMkt
+                Case StrComp("1", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.enuMarket
+                Case StrComp("2", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.enuLimit
+                Case StrComp("3", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.enuStopMarket
+                Case StrComp("4", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.enuStopLimit
+                Case StrComp("P", sOrderType, CompareMethod.Text) = 0 : OrderTypeFromString = IOrder.enuOrderType.enuReservePEG
                 Case Else
-                    OrderTypeFromString = IOrder.enuOrderType.Market
+                    OrderTypeFromString = IOrder.enuOrderType.enuMarket
             End Select
         Catch oEx As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
                                                                      sNativeExInfo)
