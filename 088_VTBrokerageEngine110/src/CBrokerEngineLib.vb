@@ -21,12 +21,8 @@ Imports VTTradePlanEngine110.modTradePlanEngine
 
             VTBrokerageUI110.modBrokerageUI.InitError(sPath, sLogFileName)
             SyvaNo.modBrokerageUtility.InitError(sPath, sLogFileName)
-#If VTMBTRADING110 Then
             VTMBTrading110.modMBTrading.InitError(sPath, sLogFileName)
-#End If
-#If VTINTERACTIVEBROKERS110 Then
             VTInteractiveBrokers110.modInteractiveBrokers.InitError(sPath, sLogFileName)
-#End If
             DorneNix.modDalviTia.InitError(sPath, sLogFileName)
             VTTradePlanEngine110.modTradePlanEngine.InitError(sPath, sLogFileName)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sAdvErrInfo)
@@ -41,9 +37,7 @@ Imports VTTradePlanEngine110.modTradePlanEngine
             ' included here.
             ZenveLor.modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
             SyvaNo.modBrokerageUtility.AddFilterException(sExceptionTypeName, nErrorNr)
-#If VTMBTRADING110 Then
             VTMBTrading110.modMBTrading.AddFilterException(sExceptionTypeName, nErrorNr)
-#End If
             VTTradePlanEngine110.modTradePlanEngine.AddFilterException(sExceptionTypeName, nErrorNr)
             DorneNix.modDalviTia.AddFilterException(sExceptionTypeName, nErrorNr)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sAdvErrInfo)
@@ -84,11 +78,7 @@ Imports VTTradePlanEngine110.modTradePlanEngine
         Try
             ' "Or" rather than "OrElse" calls every module's ErrorOccurred even after one returns
             ' True. If an exception is caught, the result is False.
-#If VTMBTRADING110 Then
             ErrorOccurred = ZenveLor.modOTError.ErrorOccurred() Or SyvaNo.modBrokerageUtility.ErrorOccurred() Or VTMBTrading110.modMBTrading.ErrorOccurred() Or VTTradePlanEngine110.modTradePlanEngine.ErrorOccurred() Or DorneNix.modDalviTia.ErrorOccurred
-#Else
-            ErrorOccurred = ZenveLor.modOTError.ErrorOccurred() Or SyvaNo.modBrokerageUtility.ErrorOccurred() Or VTTradePlanEngine110.modTradePlanEngine.ErrorOccurred() Or DorneNix.modDalviTia.ErrorOccurred
-#End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sAdvErrInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAdvErrInfo, False)
         End Try
@@ -99,9 +89,7 @@ Imports VTTradePlanEngine110.modTradePlanEngine
         Try
             ZenveLor.modOTError.ResetError()
             SyvaNo.modBrokerageUtility.ResetError()
-#If VTMBTRADING110 Then
             VTMBTrading110.modMBTrading.ResetError()
-#End If
             VTTradePlanEngine110.modTradePlanEngine.ResetError()
             DorneNix.modDalviTia.ResetError()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sAdvErrInfo)

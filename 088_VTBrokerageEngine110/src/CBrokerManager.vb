@@ -207,7 +207,7 @@ Partial Public Class CBrokerManager
 
 		moNotifyManager = New CNotificationManager
 		moAnalyzeManager = New CAnalyzeManager(moOTUtility)
-		moThreadSynch = New frmThreadSynch
+		moThreadSynch = New frmThreadSynch : Dim hThreadSynch As IntPtr = CType(moThreadSynch, frmThreadSynch).Handle ' its window is made here, on the UI thread, for the clients' BeginInvoke
 		moAlertManager = New CVTAlertManager(moDataManager, moAnalyzeManager, moOTUtility)
 		' One live-trade server object is shared by the Paper client and the live clients. The
 		' simulation, lab-mode and game-mode Paper clients get Nothing instead.
@@ -228,26 +228,16 @@ Partial Public Class CBrokerManager
 		' With this licence flag set, only that single live client is added. Otherwise the
 		' brokerage flags decide which other live clients are present.
 		If goSecurity.AuthorizedDalveDex Then
-#If VTDALVEDEX110 Then
 			mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 		Else
 			If goSecurity.AuthorizedGXTrader OrElse goSecurity.AuthorizedBrokerage Then
-#If ELROVAN Then
 				mcolBrokers.AddClient("GXTrader", New CTranscendClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 			End If
 
 			If goSecurity.AuthorizedBrokerage Then
-#If VTMBTRADING110 Then
 				mcolBrokers.AddClient("MB Trading", New CMBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
-#If VTINTERACTIVEBROKERS110 Then
 				mcolBrokers.AddClient("Interactive Brokers", New CIBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
-#If VTDALVEDEX110 Then
 				mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 			End If
 		End If
 
@@ -747,30 +737,22 @@ Partial Public Class CBrokerManager
 					'then DalveDex is set in the container rather than WELRITEC.
 
 					If mcolBrokers.ContainsClient("DalveDex") = False Then
-#If VTDALVEDEX110 Then
 						mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 						bChanged = True
 					End If
 
 				Else
 					'Not authorized for DalveDex, restore brokerage back
 					If mcolBrokers.ContainsClient("MB Trading") = False Then
-#If VTMBTRADING110 Then
 						mcolBrokers.AddClient("MB Trading", New CMBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 						bChanged = True
 					End If
 					If mcolBrokers.ContainsClient("Interactive Brokers") = False Then
-#If VTINTERACTIVEBROKERS110 Then
 						mcolBrokers.AddClient("Interactive Brokers", New CIBClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 						bChanged = True
 					End If
 					If mcolBrokers.ContainsClient("DalveDex") = False Then
-#If VTDALVEDEX110 Then
 						mcolBrokers.AddClient("DalveDex", New CDalveDexClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 						bChanged = True
 					End If
 				End If
@@ -782,9 +764,7 @@ Partial Public Class CBrokerManager
 			If goSecurity.AuthorizedBrokerage AndAlso Not goSecurity.AuthorizedDalveDex Then
 				' can only add WELRITEC if we don't have TK as a customer... TK client is already there as the alternative back-up
 				If mcolBrokers.ContainsClient("GXTrader") = False Then
-#If ELROVAN Then
 					mcolBrokers.AddClient("GXTrader", New CTranscendClient(moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moNotifyManager, moBrokerageDB, moThreadSynch))
-#End If
 					bChanged = True
 				End If
 			End If
@@ -1045,7 +1025,7 @@ Partial Public Class CBrokerManager
 				End If
 			Else
 				If StrComp(sName, moDefaultClient.Name, CompareMethod.Text) = 0 Then
-					bConnected = (moDefaultClient.PaperBased OrElse IsTranscendClient(moDefaultClient))
+					bConnected = (moDefaultClient.PaperBased OrElse TypeOf moDefaultClient Is ElroVan.CTranscendClient)
 					If (Not bConnected AndAlso _
 						(StrComp(moDefaultClient.UserID, sUserID, CompareMethod.Text) = 0 And _
 						StrComp(moDefaultClient.Password, sPassword, CompareMethod.Text) = 0 And _

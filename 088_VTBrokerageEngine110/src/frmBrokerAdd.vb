@@ -279,8 +279,8 @@ Partial Friend Class frmBrokerAdd
 
         For nIndex = 0 To mcolBrokers.NumClients - 1
             If Not mcolBrokers.Clients(nIndex).PaperBased Then
-                If Not IsTranscendClient(mcolBrokers.Clients(nIndex)) Then ' Do not allow the ability to add a Paper Trading Account
-                If Not IsDalveDexClient(mcolBrokers.Clients(nIndex)) Then ' Do not allow the ability to add a Paper Trading subclass
+                If Not TypeOf mcolBrokers.Clients(nIndex) Is CTranscendClient Then ' Do not allow the ability to add a Paper Trading Account
+                If Not TypeOf mcolBrokers.Clients(nIndex) Is CDalveDexClient Then ' Do not allow the ability to add a Paper Trading subclass
                     Me.lstBrokers.Items.Add(mcolBrokers.Clients(nIndex).Broker)
                 End If
                 End If
