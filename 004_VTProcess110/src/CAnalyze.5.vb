@@ -55,6 +55,7 @@ Partial Public Class CAnalyze
                 ' For example, strategy "X" with periodicity value 3 and compression 5 gives table
                 ' "FocusList_X_3_5-DSS".
                 If bDSS Then sFocusList = sFocusList & "-DSS"
+                CreateFocusListTable(sFocusList)
                 ' The no-op write "SET Tag=Tag" is only there to count matching rows. Zero
                 ' affected rows means the symbol is not yet in this focus list, so the INSERT
                 ' below adds it. This keeps one row per symbol, country, exchange and type.
@@ -77,6 +78,7 @@ Partial Public Class CAnalyze
                 ' A non-DSS pass also puts the symbol into the matching "-DSS" list when the
                 ' profile processes DSS. A DSS pass never touches the non-DSS list.
                 If bDSS = False And goProfile.ProcessDSS Then
+                    CreateFocusListTable(sFocusList & "-DSS")
                     'now try the DSS version
                     sSQL = "UPDATE [" & sFocusList & "-DSS" & _
                         "] SET Tag=Tag WHERE Symbol='" & SQLFixup(msSymbol) & _

@@ -187,6 +187,20 @@ Partial Public Class CAnalyze
         oRec.Close()
     End Sub
 
+    ''' <summary>
+    ''' Makes a strategy's focus-list table of a timeframe (FocusList_<strategy>_<periodicity>_<compression>,
+    ''' with -DSS for the DSS signals) in the profile database when it is not there yet: a row a symbol,
+    ''' keyed as the signal and pattern queries find it, with the signal statistics they write.
+    ''' </summary>
+    Private Shared Sub CreateFocusListTable(ByVal sTable As String)
+        If TableExists(goGlobals.gdbProfile, sTable) Then Return
+        goGlobals.gdbProfile.Execute("CREATE TABLE [" & sTable & "] ([Symbol] TEXT(50), [Country] TEXT(10), [ExchangeName] TEXT(50), [Type] SHORT, [Tag] TEXT(50), " & _
+            "[Sig] LONG, [ADV] LONG, [Bars] LONG, [SigType] LONG, [AdvisorCutoff] LONG, [Strategy] TEXT(255), [SigRunDate] DATETIME, " & _
+            "[BTHR] LONG, [BTAPR] LONG, [BTProfPct] LONG, [BTNL] LONG, [BTNS] LONG, [BTNT] LONG, [BTPL] LONG, [BTPS] LONG, [BTPT] LONG, [BTZS] LONG, [BTTDays] LONG, " & _
+            "[FTHR] LONG, [FTAPR] LONG, [FTProfPct] LONG, [FTNL] LONG, [FTNS] LONG, [FTNT] LONG, [FTPL] LONG, [FTPS] LONG, [FTPT] LONG, [FTZS] LONG, [FTTDays] LONG, " & _
+            "[ATR] SINGLE, [BPY] LONG, [GSig] LONG, [GSigCount] SINGLE, [Fulcrum] LONG, [PAT] TEXT(50), [PName] TEXT(255), [STR] SHORT, [PD] SHORT, [DSSRank] LONG)")
+    End Sub
+
     Private Shared Function TableExists(ByVal oDB As DAO.Database, ByVal sTable As String) As Boolean
         For Each oTable As DAO.TableDef In oDB.TableDefs
             If StrComp(oTable.Name, sTable, CompareMethod.Text) = 0 Then Return True

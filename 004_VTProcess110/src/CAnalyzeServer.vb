@@ -306,6 +306,7 @@ Partial Public Class CAnalyzeServer
                 oAnalysis.SymbolType = nSymbolType
                 oAnalysis.InitForSymbol()
                 oAnalysis.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+                oAnalysis.GetDataObject(String.Empty)
                 ' Added only after both initialization calls return, so a throw during setup
                 ' leaves no entry under the key.
                 mcolAnalysis.Add(sKey, oAnalysis)

@@ -457,7 +457,7 @@ Partial Public Class CSymbol
 
         'Only look up option symbols in the native format,
         'other formats will not be in a database
-        If IsOptionSymbolDalrizaFormat(msSymbol) Then
+        If mnSymbolType <> enuSymbolType.enuSymbolTypeOption OrElse IsOptionSymbolDalrizaFormat(msSymbol) Then
             ' Open the main table.
             If mrsDatabase Is Nothing Then
                 ' Open the database.
@@ -1953,6 +1953,7 @@ Partial Public Class CSymbol
 
                     If Not mrsDatabase.NoMatch Then
                         mbInDatabase = True
+                        msDatabaseFields = goSymbolMgr.RecordsetFields(mrsDatabase, nSymbolType)
                         Exit For
                     End If
                     mrsDatabase.Close()

@@ -49,9 +49,10 @@ Public MustInherit Class CStrategyBlockBase
     Protected mbChecked                     As Boolean              'Utilizado o no
     Protected msChartTemplate               As String               'Ultimo template utilizado
     ''' <summary>
-    ''' Only derived classes set or clear this; the Dirty property exposes it read-only.
+    ''' Only derived classes set or clear this; the Dirty property exposes it read-only. A new
+    ''' block is dirty until its settings are loaded or saved.
     ''' </summary>
-    Protected mbDirty                       As Boolean              'Ha sido guardado
+    Protected mbDirty                       As Boolean = True       'Ha sido guardado
     Protected mdSettingsDate                As Date                 'Fecha del ultimo Save Settings
     Protected mcolTimeframes                As SortedList           'Timeframe global
 

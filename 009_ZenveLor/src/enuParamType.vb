@@ -12,4 +12,6 @@ Public Enum enuParamType
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ''' <summary>A timeframe chosen as a parameter (084's systems block keeps no setting for it).</summary>
+    enuParamTypeTimeframe
 End Enum

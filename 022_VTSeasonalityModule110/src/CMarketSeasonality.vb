@@ -5,6 +5,13 @@
 Public NotInheritable Class CMarketSeasonality
    Inherits ZenveLor.CIndicatorBase
 
+   Public Sub New()
+      InitializeDescription("Seasonality", "SEA", "The average course of a year: the mean daily change of the close on each trading day of the year over the start to end years, compounded from the year's first trading day; market relative, less that of the reference symbol.")
+      InitializeParameters(4, New String() {"Start Year", "End Year", "Market Relative", "Reference Symbol"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeBoolean, ZenveLor.enuParamType.enuParamTypeString}, New Single() {1990, Now.Year, 0, 0})
+      InitializeParametersString(1, New Integer() {3}, New String() {"$SPX"})
+      InitializeDisplaySettings(1, New String() {"Seasonality"})
+   End Sub
+
    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
       Dim sErr As String = String.Empty
 
@@ -74,7 +81,7 @@ Public NotInheritable Class CMarketSeasonality
 
          '   Check for valid data
          If oDP.NumRec < 0 Then Exit Function
-         If oDP.Periodicity <> ZenveLor.enuPeriodicity.Daily Then Exit Function
+         If oDP.Periodicity <> ZenveLor.enuPeriodicity.enuPeriodDaily Then Exit Function
          If oDP.Compression <> 1 Then Exit Function
          If (Me.masParamValueString(0).Trim.Length = 0) Then Exit Function
          ' CInt rounds half to even, so a year of 2010.5 compares as 2010.

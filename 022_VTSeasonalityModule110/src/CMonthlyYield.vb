@@ -4,6 +4,13 @@
 Public Class CMonthlyYield
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Seasonality Monthly", "SEAM", "The average yield of each calendar month over the start to end years (market relative: against the reference symbol), on every bar of that month and as a graph of the twelve months.")
+        InitializeParameters(4, New String() {"Start Year", "End Year", "Market Relative", "Reference Symbol"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeBoolean, ZenveLor.enuParamType.enuParamTypeString}, New Single() {1990, Now.Year, 0, 0})
+        InitializeParametersString(1, New Integer() {3}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Monthly Yield"})
+    End Sub
+
     '**************************************************************
     '   Local/Private Variables
     '**************************************************************
@@ -92,7 +99,7 @@ Public Class CMonthlyYield
 
             '   Check for valid data
             If oDP.NumRec < 0 Then Exit Function
-            If oDP.Periodicity <> ZenveLor.enuPeriodicity.Daily Then Exit Function
+            If oDP.Periodicity <> ZenveLor.enuPeriodicity.enuPeriodDaily Then Exit Function
             If oDP.Compression <> 1 Then Exit Function
             If (Me.masParamValueString(0).Trim.Length = 0) Then Exit Function
             If CInt(Me.mafParamValue(1)) < CInt(Me.mafParamValue(0)) Then Exit Function
@@ -100,7 +107,7 @@ Public Class CMonthlyYield
 
             ' The year Singles convert to Integer for Date. The result is indexed by calendar
             ' month 1 to 12, so it needs index 12.
-            If CyraLia.CSeasonalityModule.indMonthlySeasonality(oDP, CyraLia.CSeasonalityModule.enuSeasonalityStats.AvgMonthly, New Date(Me.mafParamValue(0), 1, 1), New Date(Me.mafParamValue(1), 12, 31), Me.mafParamValue(2), Me.masParamValueString(0), ZenveLor.enuSeasonalityPeriodicity.Monthly, afMonthlySeasonality) = False Then Exit Function
+            If CyraLia.CSeasonalityModule.indMonthlySeasonality(oDP, CyraLia.CSeasonalityModule.enuSeasonalityStats.AvgMonthly, New Date(Me.mafParamValue(0), 1, 1), New Date(Me.mafParamValue(1), 12, 31), Me.mafParamValue(2), Me.masParamValueString(0), ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityMonthly, afMonthlySeasonality) = False Then Exit Function
 
 
             ReDim afSeasonality(0 To (oDP.NumRec - 1))
@@ -122,7 +129,7 @@ Public Class CMonthlyYield
                 If moGraph Is Nothing Then
                ' A PlotArea of -1 gets a new area tagged MSEA. An existing area is reused.
                If oPlotFF.PlotArea = -1 Then
-                  oPlotFF.PlotArea = oPlotFF.GraphManager.OTPicture.GetPlotArea("MSEA", ZenveLor.enuPlotType.Indicator)
+                  oPlotFF.PlotArea = oPlotFF.GraphManager.OTPicture.GetPlotArea("MSEA", ZenveLor.enuPlotType.enuPlotTypeIndicator)
                End If
                     ' This passes False where CQuarterlyYield passes True. The graph receives the
                     ' per-month table.

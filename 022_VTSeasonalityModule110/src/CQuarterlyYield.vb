@@ -4,6 +4,13 @@
 Public Class CQuarterlyYield
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Seasonality Quarterly", "SEAQ", "The average yield of each calendar quarter over the start to end years (market relative: against the reference symbol), on every bar of that quarter and as a graph of the four quarters.")
+        InitializeParameters(4, New String() {"Start Year", "End Year", "Market Relative", "Reference Symbol"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeBoolean, ZenveLor.enuParamType.enuParamTypeString}, New Single() {1990, Now.Year, 0, 0})
+        InitializeParametersString(1, New Integer() {3}, New String() {"$SPX"})
+        InitializeDisplaySettings(1, New String() {"Quarterly Yield"})
+    End Sub
+
     '**************************************************************
     '   Local/Private Variables
     '**************************************************************
@@ -92,14 +99,14 @@ Public Class CQuarterlyYield
 
             '   Check for valid data
             If oDP.NumRec < 0 Then Exit Function
-            If oDP.Periodicity <> ZenveLor.enuPeriodicity.Daily Then Exit Function
+            If oDP.Periodicity <> ZenveLor.enuPeriodicity.enuPeriodDaily Then Exit Function
             If oDP.Compression <> 1 Then Exit Function
             If (Me.masParamValueString(0).Trim.Length = 0) Then Exit Function
             If CInt(Me.mafParamValue(1)) < CInt(Me.mafParamValue(0)) Then Exit Function
 
             ' The year Singles convert to Integer for Date. The result is indexed by calendar
             ' month 1 to 12, so it needs index 12.
-            If CyraLia.CSeasonalityModule.indMonthlySeasonality(oDP, CyraLia.CSeasonalityModule.enuSeasonalityStats.AvgQuarterly, New Date(Me.mafParamValue(0), 1, 1), New Date(Me.mafParamValue(1), 12, 31), Me.mafParamValue(2), Me.masParamValueString(0), ZenveLor.enuSeasonalityPeriodicity.Quarterly, afMonthlySeasonality) = False Then Exit Function
+            If CyraLia.CSeasonalityModule.indMonthlySeasonality(oDP, CyraLia.CSeasonalityModule.enuSeasonalityStats.AvgQuarterly, New Date(Me.mafParamValue(0), 1, 1), New Date(Me.mafParamValue(1), 12, 31), Me.mafParamValue(2), Me.masParamValueString(0), ZenveLor.enuSeasonalityPeriodicity.enuSeasonalityQuarterly, afMonthlySeasonality) = False Then Exit Function
 
 
             ReDim afSeasonality(0 To (oDP.NumRec - 1))
@@ -121,7 +128,7 @@ Public Class CQuarterlyYield
                 If moGraph Is Nothing Then
                ' A PlotArea of -1 gets a new area tagged QSEA. An existing area is reused.
                If oPlotFF.PlotArea = -1 Then
-                  oPlotFF.PlotArea = oPlotFF.GraphManager.OTPicture.GetPlotArea("QSEA", ZenveLor.enuPlotType.Indicator)
+                  oPlotFF.PlotArea = oPlotFF.GraphManager.OTPicture.GetPlotArea("QSEA", ZenveLor.enuPlotType.enuPlotTypeIndicator)
                End If
                     ' The graph receives the per-month table, not the per-bar array.
                     moGraph = New CGraphSeasonal(True, oPlotFF.PlotArea, manLineColor(0), Me.DisplayCaption)

@@ -5,6 +5,12 @@
 Public NotInheritable Class CSeasonalCorrelation
     Inherits ZenveLor.CIndicatorBase
 
+    Public Sub New()
+        InitializeDescription("Seasonal Correlation", "SEACOR", "How closely the closes have followed the seasonality of the start to end years: their normalized correlation with it over the period.")
+        InitializeParameters(3, New String() {"Period", "Start Year", "End Year"}, New ZenveLor.enuParamType() {ZenveLor.enuParamType.enuParamTypePeriod, ZenveLor.enuParamType.enuParamTypeInteger, ZenveLor.enuParamType.enuParamTypeInteger}, New Single() {20, 1990, Now.Year})
+        InitializeDisplaySettings(1, New String() {"Seasonal Correlation"})
+    End Sub
+
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sErr As String = String.Empty
 
@@ -71,7 +77,7 @@ Public NotInheritable Class CSeasonalCorrelation
         '   Check for valid data
         If oDP.NumRec < 0 Then Exit Function
         ' A NumRec of zero passes, and the ReDims below then make empty arrays.
-        If oDP.Periodicity <> ZenveLor.enuPeriodicity.Daily Then Exit Function
+        If oDP.Periodicity <> ZenveLor.enuPeriodicity.enuPeriodDaily Then Exit Function
         If oDP.Compression <> 1 Then Exit Function
         ' Parameters 1 and 2 form the range passed to Seasonality, and 2 must not be below 1.
         If CInt(Me.mafParamValue(2)) < CInt(Me.mafParamValue(1)) Then Exit Function

@@ -21,7 +21,7 @@ Implements IDisposable, ISerializable
   Private Shared moStocksKB As CARM2KB
   Private Shared moFundsKB As CARM2KB
   Private Shared moFuturesKB As CARM2KB
-  Private Shared moLastNetwork As CARM2R3
+  Private Shared moLastNetwork As New CARM2R3
 
   ''' <summary>
   ''' Bars of slack passed to GetSignal when reading each system's signal at a record.

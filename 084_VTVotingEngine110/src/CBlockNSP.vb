@@ -15,6 +15,15 @@ Public Class CBlockNSP
     Inherits VTVotingEngine110.CBlockNSPBase
     Implements System.Runtime.Serialization.ISerializable
 
+    ''' <summary>A new block (the editor creates blocks by name).</summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>A copied block (the editor's clipboard), restored as the base restores it.</summary>
+    Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(oData, oContext)
+    End Sub
+
     ''' <summary>
     ''' Block for NSP-31 with no options of its own. True when the NSP-31 file was absent at the
     ''' last LoadSettings, and it is set nowhere else.

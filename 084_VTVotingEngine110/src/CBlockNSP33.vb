@@ -15,6 +15,15 @@ Public Class CBlockNSP33
     Inherits VTVotingEngine110.CBlockNSPBase
     Implements System.Runtime.Serialization.ISerializable
 
+    ''' <summary>A new block (the editor creates blocks by name).</summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>A copied block (the editor's clipboard), restored as the base restores it.</summary>
+    Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(oData, oContext)
+    End Sub
+
     ''' <summary>
     ''' True selects the plain NSP-33 strategy file and False selects the " ARM" variant. It is also
     ''' the only option shown in the dialog.

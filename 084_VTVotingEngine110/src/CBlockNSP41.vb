@@ -22,6 +22,16 @@ Imports dao
     Inherits CBlockNSPBase
     Implements ISerializable
 
+    ''' <summary>A new block (the editor creates blocks by name).</summary>
+    Public Sub New()
+    End Sub
+
+    ''' <summary>A copied block (the editor's clipboard), restored as the base restores it.</summary>
+    Protected Sub New(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(oData, oContext)
+        mbAllowShorts = oData.GetBoolean("mbAllowShorts")
+    End Sub
+
     Private mbAllowShorts As Boolean
     Private mbDisabled As Boolean
 

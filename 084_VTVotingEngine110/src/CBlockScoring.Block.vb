@@ -8,7 +8,7 @@ Imports VelnoMex
 ''' The block's identity, constructors and serialization, and the network statistics tables:
 ''' what the strategy tree asks of every block and the other files of CBlockScoring do not hold.
 ''' </summary>
-Partial Public Class CBlockScoring
+<Serializable()> Partial Public Class CBlockScoring
 
     ''' <summary>The statistics and regression tables of the long and the short network.</summary>
     Private madtStatsL() As DataTable

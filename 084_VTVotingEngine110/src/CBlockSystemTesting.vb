@@ -1126,7 +1126,7 @@ Imports ZenveLor.modMain
                     oSys = CType(gcolAllSystemObjects.Item(sID), CSystemBase)
                     If oSys.Compiled Then
                         For nParam = 0 To oSys.NumParameters - 1
-                            If Not oSys.ParameterType(nParam) = enuParamType.enuParamTypeString And Not oSys.ParameterType(nParam) = enuParamType.enuParamTypePeriod Then
+                            If Not oSys.ParameterType(nParam) = enuParamType.enuParamTypeString And Not oSys.ParameterType(nParam) = enuParamType.enuParamTypeTimeframe Then
                                 ' Same index rule as InitSystems: child row nParam is parameter
                                 ' nParam, because the rows are loaded ordered by Parameter.
                                 oRowChild = oRow.GetChildRows("Systems")(nParam)
@@ -1813,7 +1813,7 @@ Imports ZenveLor.modMain
             ' rows are never read.
             If oSys.Compiled Then
                 For nParam = 0 To nNumParam - 1
-                    If oSys.ParameterType(nParam) <> enuParamType.enuParamTypeString And oSys.ParameterType(nParam) <> enuParamType.enuParamTypePeriod Then
+                    If oSys.ParameterType(nParam) <> enuParamType.enuParamTypeString And oSys.ParameterType(nParam) <> enuParamType.enuParamTypeTimeframe Then
                         ' Child rows come back in the order LoadSystemsData read them, by Name and
                         ' then Parameter, and AddSystemParameters numbers Parameter from 0. So
                         ' index nParam picks the row for parameter nParam. Constant and timeframe

@@ -473,7 +473,7 @@ Partial Public Class CDP
 
         ' A variable tick size is assumed only for ASX when the trade period gives a tick size of
         ' 0.
-        mbVariableTickSize = moTradePeriodPC.TickSize = 0 AndAlso String.Compare(msExchange, "ASX", True) = 0
+        mbVariableTickSize = moTradePeriodPC IsNot Nothing AndAlso moTradePeriodPC.TickSize = 0 AndAlso String.Compare(msExchange, "ASX", True) = 0
     End Sub
 
     Private Function NewBarInBasePC(ByRef dTime As Date, ByRef fOpen As Single, ByRef fHigh As Single, ByRef fLow As Single, ByRef fLast As Single, ByRef fVolume As Single) As Boolean

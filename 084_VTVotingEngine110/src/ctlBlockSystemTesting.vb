@@ -728,7 +728,7 @@ Friend Class ctlBlockSystemTesting
             ' Timeframe and choice-box parameters get no row. Parameter keeps the system's own
             ' index, so gaps can appear. For example, if parameter 1 is a timeframe, the rows are
             ' 0, 2, 3 and so on.
-            If (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypePeriod) And (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypeEnum) Then
+            If (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypeTimeframe) And (oSystemBase.ParameterType(nParameter) <> enuParamType.enuParamTypeEnum) Then
                 nRow = mdvParameters.AddNew()
                 nRow("Name") = sName
                 nRow("Parameter") = nParameter

@@ -81,5 +81,5 @@ Partial Class frmBlockVoting
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents ctlBlockVoting1 As VTVotingEngine110.ctlBlockVoting
+    Friend WithEvents ctlBlockVoting1 As New VTVotingEngine110.ctlBlockVoting
 End Class

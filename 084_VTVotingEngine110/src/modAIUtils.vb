@@ -1077,7 +1077,7 @@ Public Module modAIUtils
 
 		Try
 			Select Case nAIType
-				Case VelnoMex.modAITypes.enuAIType.enuNeuralNetwork
+				Case VelnoMex.modAITypes.enuAIType.enuFuzzyLogic
 					sFullTable = sUniqueID & "_Variables"
 				Case VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm
 					sFullTable = sUniqueID & CStr(IIf(bDataFilters, "_DataFilters", "_GAGenes"))

@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports ZenveLor.modLocalize
 Imports ZenveLor.modOTError
-Imports CyraLia.modMain
 Imports VelnoMex.modUtilityMain
 Imports IxvoNix.modMain
 
@@ -295,7 +294,7 @@ Partial Public Class mdiMain
     Public Sub mnuPrintReports_Click(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles mnuPrintReports.Click
         Dim sExcept As String = String.Empty
         Try
-            goConverted.mnuPopupPositionsPropertiesClick()
+            goConverted.mnuPrintReportsClick()
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sExcept)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExcept, True)
         End Try

@@ -331,6 +331,7 @@ Partial Public Class CChart
         mnPeriodicity = enuPeriodicity.enuPeriodDaily
         mnCompression = 1
         mlNumRec = 100
+        mbVisible = True
         mbTitlebarVisible = True
         mbShowDateScale = True
         mbShowVolumeData = True
@@ -512,7 +513,7 @@ Partial Public Class CChart
         Next
         moTemplate.GetPlots(oPlots)
         For nIndex As Integer = 0 To oPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(oPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = oPlots.Item(nIndex)
             If Not oPlotTemplate.Plottable Is Nothing Then
                 AddPlottable2(CType(CChartTemplate.ClonePlottable(oPlotTemplate.Plottable, oPlotTemplate.ProgID), IZalviRo), oPlotTemplate.ProgID, oPlotTemplate.SubProgId, False, oPlotTemplate.PlotArea, Not moDP Is Nothing)
             End If

@@ -175,8 +175,8 @@ Partial Public Class CChartTemplate
         With oIni
             mnChartType = CType(.LoadData(SECTION_CHART, "ChartType", CInt(mnChartType)), enuChartType)
             mnColorScheme = CType(.LoadData(SECTION_CHART, "ColorScheme", CInt(mnColorScheme)), enuChartColorScheme)
-            moFont = .LoadData(SECTION_CHART, "Font", moFont)
-            moChevronFont = .LoadData(SECTION_CHART, "ChevronFont", moChevronFont)
+            moFont = LoadFont(oIni, "Font", moFont)
+            moChevronFont = LoadFont(oIni, "ChevronFont", moChevronFont)
             mnColorBackground = .LoadData(SECTION_CHART, "ColorBackground", mnColorBackground)
             mnColorTitle = .LoadData(SECTION_CHART, "ColorTitle", mnColorTitle)
             mnColorText = .LoadData(SECTION_CHART, "ColorText", mnColorText)
@@ -268,6 +268,20 @@ Partial Public Class CChartTemplate
         LoadFulcrum(oIni)
         moColorChart.Load(oIni)
     End Sub
+
+    ''' <summary>
+    ''' A font of the template, from the keys CIni keeps a font under (_FontName, _FontHeight, _FontBold,
+    ''' _FontItalic). CIni.LoadData(Font) makes a COM StdFont, which Mono can't create: the
+    ''' managed OleAut.StdFont stands in.
+    ''' </summary>
+    Private Shared Function LoadFont(ByVal oIni As CIni, ByVal sItem As String, ByVal oDefault As stdole.Font) As stdole.Font
+        Dim oFont As New OleAut.StdFont
+        oFont.Name = oIni.LoadData(SECTION_CHART, sItem & "_FontName", If(oDefault Is Nothing, "Arial", oDefault.Name))
+        oFont.Size = oIni.LoadData(SECTION_CHART, sItem & "_FontHeight", If(oDefault Is Nothing, 8D, oDefault.Size))
+        oFont.Bold = oIni.LoadData(SECTION_CHART, sItem & "_FontBold", Not oDefault Is Nothing AndAlso oDefault.Bold)
+        oFont.Italic = oIni.LoadData(SECTION_CHART, sItem & "_FontItalic", Not oDefault Is Nothing AndAlso oDefault.Italic)
+        Return oFont
+    End Function
 
     ''' <summary>Writes the template back into its own table.</summary>
     Public Sub Save()
@@ -439,7 +453,7 @@ Partial Public Class CChartTemplate
     ''' <summary>Copies of the template's plots into a collection.</summary>
     Public Sub GetPlots(ByVal oPlots As CPlotTemplateCollectionCore)
         For nIndex As Integer = 0 To moPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(moPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = moPlots.Item(nIndex)
             oPlots.Add(CType(oPlotTemplate.Clone(), CPlotTemplate))
         Next
     End Sub
@@ -448,7 +462,7 @@ Partial Public Class CChartTemplate
     Public Sub SetPlots(ByVal oPlots As CPlotTemplateCollectionCore)
         moPlots = New CPlotTemplateCollectionCore
         For nIndex As Integer = 0 To oPlots.Count - 1
-            moPlots.Add(CType(CType(oPlots(nIndex), CPlotTemplate).Clone(), CPlotTemplate))
+            moPlots.Add(CType(oPlots.Item(nIndex).Clone(), CPlotTemplate))
         Next
         mbDirty = True
     End Sub
@@ -457,7 +471,7 @@ Partial Public Class CChartTemplate
     Public Sub RemovePlot(ByVal oPlot As IOTSystemPlotEx, ByRef bRemoved As Boolean)
         bRemoved = False
         For nIndex As Integer = 0 To moPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(moPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = moPlots.Item(nIndex)
             If String.Compare(oPlotTemplate.ProgID, oPlot.ProgID, True) = 0 AndAlso oPlotTemplate.Type = oPlot.PlotType AndAlso _
                (oPlot.GetChild Is Nothing OrElse oPlotTemplate.Plottable Is Nothing OrElse oPlotTemplate.Plottable.CompareTo(CType(oPlot.GetChild, IZalviRo)) = 0) Then
                 moPlots.Remove(nIndex)
@@ -471,7 +485,7 @@ Partial Public Class CChartTemplate
     ''' <summary>Records the pane a plot of the template stands in.</summary>
     Public Sub UpdatePlotArea(ByVal sProgID As String, ByVal nSubProgID As Integer, ByVal nPlotArea As enuPCDChartZone)
         For nIndex As Integer = 0 To moPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(moPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = moPlots.Item(nIndex)
             If String.Compare(oPlotTemplate.ProgID, sProgID, True) = 0 AndAlso oPlotTemplate.SubProgId = nSubProgID AndAlso oPlotTemplate.PlotArea <> nPlotArea Then
                 oPlotTemplate.PlotArea = nPlotArea
                 mbDirty = True
@@ -483,7 +497,7 @@ Partial Public Class CChartTemplate
     Public Sub UpdateTemplate(ByVal oPlottable As IZalviRo)
         If oPlottable Is Nothing Then Exit Sub
         For nIndex As Integer = 0 To moPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(moPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = moPlots.Item(nIndex)
             If Not oPlotTemplate.Plottable Is Nothing AndAlso Not oPlotTemplate.Plottable Is oPlottable AndAlso oPlotTemplate.Plottable.CompareTo(oPlottable) = 0 Then
                 oPlotTemplate.Plottable = CType(ClonePlottable(oPlottable, oPlotTemplate.ProgID), IZalviRo)
                 mbDirty = True
@@ -508,7 +522,7 @@ Partial Public Class CChartTemplate
     Private Shared Sub CopyPlottable(ByVal oFrom As CPlottableBase, ByVal oTo As CPlottableBase)
         For nParam As Integer = 0 To Math.Min(oFrom.NumParameters, oTo.NumParameters) - 1
             oTo.ParameterValue(nParam) = oFrom.ParameterValue(nParam)
-            oTo.ParameterValueString(nParam) = oFrom.ParameterValueString(nParam)
+            If oFrom.ParameterType(nParam) = enuParamType.enuParamTypeString Then oTo.ParameterValueString(nParam) = oFrom.ParameterValueString(nParam)
         Next
         For nLine As Integer = 0 To Math.Min(oFrom.NumLines, oTo.NumLines) - 1
             oTo.LineColor(nLine) = oFrom.LineColor(nLine)
@@ -606,7 +620,7 @@ Partial Public Class CChartTemplate
             End If
             For nParam As Integer = 0 To oPlottable.NumParameters - 1
                 oPlottable.ParameterValue(nParam) = oIni.LoadData(SECTION_PLOTS, sKey & "Param" & nParam, oPlottable.ParameterValue(nParam))
-                oPlottable.ParameterValueString(nParam) = oIni.LoadData(SECTION_PLOTS, sKey & "ParamText" & nParam, oPlottable.ParameterValueString(nParam))
+                If oPlottable.ParameterType(nParam) = enuParamType.enuParamTypeString Then oPlottable.ParameterValueString(nParam) = oIni.LoadData(SECTION_PLOTS, sKey & "ParamText" & nParam, oPlottable.ParameterValueString(nParam))
             Next
             For nLine As Integer = 0 To oPlottable.NumLines - 1
                 oPlottable.LineColor(nLine) = Drawing.ColorTranslator.FromWin32(oIni.LoadData(SECTION_PLOTS, sKey & "LineColor" & nLine, Drawing.ColorTranslator.ToWin32(oPlottable.LineColor(nLine))))
@@ -622,7 +636,7 @@ Partial Public Class CChartTemplate
         oIni.DeleteSection(SECTION_PLOTS)
         oIni.SaveData(SECTION_PLOTS, "Count", moPlots.Count)
         For nIndex As Integer = 0 To moPlots.Count - 1
-            Dim oPlotTemplate As CPlotTemplate = CType(moPlots(nIndex), CPlotTemplate)
+            Dim oPlotTemplate As CPlotTemplate = moPlots.Item(nIndex)
             Dim sKey As String = "Plot" & nIndex & "."
             Dim oPlottable As CPlottableBase = TryCast(oPlotTemplate.Plottable, CPlottableBase)
             oIni.SaveData(SECTION_PLOTS, sKey & "ProgID", If(oPlotTemplate.ProgID, String.Empty))
@@ -632,7 +646,7 @@ Partial Public Class CChartTemplate
             If oPlottable Is Nothing Then Continue For
             For nParam As Integer = 0 To oPlottable.NumParameters - 1
                 oIni.SaveData(SECTION_PLOTS, sKey & "Param" & nParam, oPlottable.ParameterValue(nParam))
-                oIni.SaveData(SECTION_PLOTS, sKey & "ParamText" & nParam, If(oPlottable.ParameterValueString(nParam), String.Empty))
+                If oPlottable.ParameterType(nParam) = enuParamType.enuParamTypeString Then oIni.SaveData(SECTION_PLOTS, sKey & "ParamText" & nParam, If(oPlottable.ParameterValueString(nParam), String.Empty))
             Next
             For nLine As Integer = 0 To oPlottable.NumLines - 1
                 oIni.SaveData(SECTION_PLOTS, sKey & "LineColor" & nLine, Drawing.ColorTranslator.ToWin32(oPlottable.LineColor(nLine)))

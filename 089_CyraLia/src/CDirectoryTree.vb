@@ -420,8 +420,9 @@ Partial Public Class CDirectoryTree
 			' trailing backslash is added before comparing, so "C:\a" and "C:\a\" are treated the
 			' same.
 			If sPath.Chars(sPath.Length - 1) <> "\"c Then sPath = sPath & "\"
-			
-			If String.Compare(oRoot.FullPath, sPath, True) = 0 Then
+			' Both slashes separate folders (the file system's paths come back with "/" on Mono,
+			' the program builds them with "\"), and a folder's path may end with one or not.
+			If String.Compare(oRoot.FullPath.Replace("/"c, "\"c).TrimEnd("\"c), sPath.Replace("/"c, "\"c).TrimEnd("\"c), True) = 0 Then
 				
 				DirectoryItem = oRoot
 				Exit Function

@@ -136,7 +136,7 @@ Friend Class CMoneyZoneChart
             matScales(lScaleNum).bUseThisScale = False
         Next
 
-        moFont = New stdole.StdFontClass()
+        moFont = New OleAut.StdFont()
         moFont.Name = "Arial"
         moFont.Size = 8
         moFont.Bold = True

@@ -68,7 +68,8 @@ Public Class CCoreLib
 
             goVotingEngineLib = oVotingEngineLib
             goPatternMgr = oPatternManager
-            ' goSecurity must already exist; unlike ReInitialize, there is no Nothing check here.
+            ' The licence object (090's CSecurity), made here as the other parts make theirs.
+            If goSecurity Is Nothing Then goSecurity = New CSecurity
             goSecurity.Initialize()
 
             goChartTemplateMgr = New CChartTemplateMgr

@@ -8,7 +8,7 @@ Public NotInheritable Class CSeasonalityIndicator
     Inherits CIndicatorBase
 
     Public Sub New()
-        InitializeDescription("Seasonality", "SEAFUT", "Each bar's date on the symbol's yearly seasonal profile.")
+        InitializeDescription("Seasonality Futures", "SEAFUT", "Each bar's date on the symbol's yearly seasonal profile.")
         InitializeIndicator(enuIndicatorType.enuIndicatorTypeLevel)
         InitializeDisplaySettings(1, New String() {"Seasonality"})
     End Sub

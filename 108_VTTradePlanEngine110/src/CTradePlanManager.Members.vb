@@ -600,11 +600,28 @@ Partial Public Class CTradePlanManager
     End Function
     Public Sub CreateSpreadPlan(ByVal oTradePlan As ITradePlan, ByVal bTemplateStyle As Boolean) Implements ITradePlanManager.CreateSpreadPlan
     End Sub
+    ''' <summary>
+    ''' The program's one trade throttle (the "Throttle" PrivoTra method that 084 loaded), shared by
+    ''' every manager: the menu shows it through the engine's default manager, and the throttle and
+    ''' the modes refresh and close it through the current broker's.
+    ''' </summary>
+    Private Shared moThrottle As CPrivoTraMethodBase
+
+    ''' <summary>Creates the throttle unless it is open (bReopen closes it first), and shows its window from dStartDate.</summary>
     Public Sub ShowTradeThrottle(ByVal dStartDate As Date, ByVal bBaseThrottle As Boolean, ByVal bReopen As Boolean) Implements ITradePlanManager.ShowTradeThrottle
+        If bReopen Then CloseTradeThrottle(False)
+        If moThrottle Is Nothing Then moThrottle = VTVotingEngine110.CVotingEngineLib.CreatePrivoTraMethodObject(CStr(VTVotingEngine110.modSDK.gcolAllPrivoTraMethods("Throttle")))
+        If moThrottle Is Nothing Then Exit Sub
+        moThrottle.Initialize(moOTUtility, If(moDataManager, goBrokerManager.DataManager), dStartDate, bBaseThrottle)
     End Sub
+    ''' <summary>Every caller closes without warning; the throttle's own window asks before its Exit.</summary>
     Public Sub CloseTradeThrottle(ByVal bWarn As Boolean) Implements ITradePlanManager.CloseTradeThrottle
+        Dim oThrottle As CPrivoTraMethodBase = moThrottle
+        moThrottle = Nothing
+        If oThrottle IsNot Nothing Then oThrottle.Shutdown()
     End Sub
     Public Sub RefreshTradeThrottle(ByVal bUpdateMarketState As Boolean) Implements ITradePlanManager.RefreshTradeThrottle
+        If moThrottle IsNot Nothing Then moThrottle.RefreshUI(bUpdateMarketState)
     End Sub
     Public Sub StartLabSession() Implements ITradePlanManager.StartLabSession
     End Sub

@@ -310,7 +310,7 @@ Public Class CSignalWatch
     End Sub
 
     Public Sub RemoveTrendlineAlert(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal lAlertID As Integer, ByVal bRemoveChart As Boolean) Implements IOTSignalWatch.RemoveTrendlineAlert
-        If Not goAlertManager Is Nothing Then goAlertManager.RemoveAlert(lAlertID, bRemoveChart)
+        ' The alert manager removes the alert and asks for its line to leave the symbol's chart.
         If bRemoveChart Then RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
     End Sub
 
@@ -339,9 +339,9 @@ Public Class CSignalWatch
         If Not moLaunch.Main Is Nothing Then moLaunch.Main.UI.UpdateTradeViewUI()
     End Sub
 
+    ''' <summary>The brokerage engine connected the broker: the brokerage's menus and toolbars show it.</summary>
     Public Sub SetBroker(ByVal sBroker As String) Implements IOTSignalWatch.SetBroker
-        Dim sError As String = String.Empty
-        If Not goBrokerManager.SetDefaultBroker(sBroker, False, sError) AndAlso Len(sError) > 0 Then Log(sError)
+        If Not moLaunch.Main Is Nothing Then moLaunch.Main.UI.UpdateTradeViewUI()
     End Sub
 
     Public Sub RefreshRowFL(ByVal sSymbol As String) Implements IOTSignalWatch.RefreshRowFL
@@ -422,10 +422,12 @@ Public Class CSignalWatch
         Return goWorld.GetAnalyzeSettings(goTradePeriodMgr.DefaultTP(nPeriodicity, nCompression), nPeriodicity, nCompression, tSettings)
     End Function
 
+    ''' <summary>
+    ''' The brokerage engine resets its open valuations (its SynchOpenPositions calls this first and
+    ''' then sets each position anew through the world); the program keeps none of its own.
+    ''' </summary>
     Public Function ResetOpenPositions() As Boolean Implements IOTSignalWatch.ResetOpenPositions
-        If goBrokerManager Is Nothing Then Return False
-        goBrokerManager.SynchOpenPositions()
-        Return True
+        Return Not goBrokerManager Is Nothing
     End Function
 
     Public Function RefreshList(ByVal sListID As String) As Boolean Implements IOTSignalWatch.RefreshList

@@ -210,14 +210,15 @@ Partial Public Class CVTLaunch
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(goProfile.ProfileDatabase)
         CWorld.CreateTables(goGlobals.gdbProfile)
         goWorld = New CWorld(goProfile, Me)
-        ' The profile's market date (a fixed one for a replayed or made market) is the program's clock.
-        goTradePeriodMgr.FixedMarketDate = goProfile.FixedMarketDate
-        If goProfile.FixedMarketDate Then goTradePeriodMgr.MarketDate = goProfile.MarketDate
         ' The profile's results database (Results\name.otr), which the strategies keep their results in.
         goGlobals.Utility.InitializeResults(goProfile.Name)
         goVote = New VTVotingEngine110.CStrategyManager
         goProfile.LoadPeriods(True)
         goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
+        ' The profile's market date (a fixed one for a replayed or made market) is the program's
+        ' clock; the profile reads its settings on first asking for its mode.
+        goTradePeriodMgr.FixedMarketDate = goProfile.FixedMarketDate
+        If goProfile.FixedMarketDate Then goTradePeriodMgr.MarketDate = goProfile.MarketDate
     End Sub
 
     ''' <summary>The data server loads the profile's timeframes (the daily one at least).</summary>

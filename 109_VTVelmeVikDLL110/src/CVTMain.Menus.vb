@@ -222,25 +222,6 @@ Partial Public Class CVTMain
         Process.Start(sUrl)
     End Sub
 
-    Private Function AskProfileName(ByVal sTitle As String) As String
-        Dim oForm As New VTVBA110.frmSaveAs
-        Dim colUsed As New ArrayList(Directory.GetFiles(AppPath & "PROFILES", "*.vtp").Select(Function(s) Path.GetFileNameWithoutExtension(s)).ToList())
-        oForm.Text = sTitle
-        oForm.Initialize(String.Empty, colUsed)
-        If ShowDialogForm(oForm) <> DialogResult.OK Then Return String.Empty
-        Return oForm.SelectedName
-    End Function
-
-    Private Function ChooseProfile(ByVal sTitle As String) As String
-        Using oDialog As New OpenFileDialog
-            oDialog.Title = sTitle
-            oDialog.InitialDirectory = AppPath & "PROFILES"
-            oDialog.Filter = TL("VelmeVik Maps (*%1)|*%2", ".vtp", ".vtp")
-            If oDialog.ShowDialog(MainForm()) <> DialogResult.OK Then Return String.Empty
-            Return oDialog.FileName
-        End Using
-    End Function
-
     ''' <summary>The symbols of a list file (a map, a profile or a text file) join the focus list.</summary>
     Private Sub ImportSymbolFile(ByVal sFile As String)
         Dim oImport As New CyraLia.CSymbolImport
@@ -594,8 +575,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuFileDeleteClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileDeleteClick
-        ' A profile other than the open one is deleted (chosen in the dialog unless given).
-        Dim sPath As String = If(Len(sProfile) > 0, AppPath & "PROFILES\" & sProfile & ".vtp", ChooseProfile(TL("Delete Profile")))
+        ' The profile chosen in the main window's dialog (none when cancelled), other than the open one, is deleted.
+        Dim sPath As String = sProfile
         If Len(sPath) = 0 Then Exit Sub
         If String.Compare(IO.Path.GetFullPath(sPath), IO.Path.GetFullPath(goProfile.ProfileDatabase), True) = 0 Then MsgBox(TL("The open profile can't be deleted."), MsgBoxStyle.Exclamation) : Exit Sub
         If MsgBox(TL("Delete the profile %1?", IO.Path.GetFileNameWithoutExtension(sPath)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
@@ -604,17 +585,15 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
-        ' A new profile (named in the save dialog unless given): empty, with the open profile's settings file made anew.
-        Dim sName As String = If(Len(sProfile) > 0, sProfile, AskProfileName(TL("New Profile")))
-        If Len(sName) = 0 Then Exit Sub
-        CType(moLaunch, IOTProcessCallback).UpdateProfile(AppPath & "PROFILES\" & sName & ".vtp")
+        ' A new profile, the file named in the main window's save dialog (none when cancelled), made empty and opened.
+        If Len(sProfile) = 0 Then Exit Sub
+        CType(moLaunch, IOTProcessCallback).UpdateProfile(sProfile)
         RefreshFocusList()
     End Sub
 
     Public Sub mnuFileOpenClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileOpenClick
-        Dim sPath As String = sProfile
-        If Len(sPath) = 0 Then sPath = ChooseProfile(TL("Open Profile"))
-        If Len(sPath) > 0 Then mnuFileOpenProfileClick(sPath)
+        ' The profile chosen in the main window's dialog (none when cancelled).
+        If Len(sProfile) > 0 Then mnuFileOpenProfileClick(sProfile)
     End Sub
 
     Public Sub mnuFileOpenProfileClick(ByVal sProfileName As String) Implements IVTMDIMain.mnuFileOpenProfileClick
@@ -642,10 +621,9 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuFileSaveAsClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileSaveAsClick
-        ' The open profile is copied under a new name, which then opens.
-        Dim sName As String = If(Len(sProfile) > 0, sProfile, AskProfileName(TL("Save Profile As")))
-        If Len(sName) = 0 Then Exit Sub
-        Dim sTo As String = AppPath & "PROFILES\" & sName & ".vtp"
+        ' The open profile is copied to the file named in the main window's save dialog (none when cancelled), which then opens.
+        If Len(sProfile) = 0 Then Exit Sub
+        Dim sTo As String = sProfile
         goGlobals.gdbProfile.Close()
         IO.File.Copy(goProfile.ProfileDatabase, sTo, True)
         CType(moLaunch, IOTProcessCallback).UpdateProfile(sTo)

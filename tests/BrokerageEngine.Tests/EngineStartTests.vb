@@ -6,11 +6,11 @@ Imports VTBrokerageEngine110
 ''' <summary>The brokerage engine as the program starts it, on the brokerage database the build ships.</summary>
 Public Class EngineStartTests
 
-    <Fact>
-    Public Sub TheEngineStartsOnTheShippedDatabaseWithThePaperBrokerConnected()
+    ''' <summary>The engine started as the launcher starts it (goBrokerManager).</summary>
+    Friend Shared Function StartedEngine() As IBrokerManager
         NewBrokerageDB().Close()
         goProcess = MadeObject(Of IOTProcessStatus).Make()
-        Dim oSignalWatch As IOTSignalWatch = MadeObject(Of IOTSignalWatch).Make("Mode", enuMode.REAL_MODE,
+        Dim oSignalWatch As IOTSignalWatch = MadeObject(Of IOTSignalWatch).Make("Mode", enuMode.REAL_MODE, "Periodicity", enuPeriodicity.enuPeriodDaily, "Compression", 1S,
             "MainWindowDetails", New Func(Of Object(), Object)(Function(a)
                                                                    a(0) = MadeObject(Of IWindowInfo).Make("Handle", 0)
                                                                    Return Nothing
@@ -22,6 +22,12 @@ Public Class EngineStartTests
         oEngine.Initialize(oSignalWatch, MadeObject(Of IOTDPMgr).Make(), MadeObject(Of IAlertNotify).Make(), MadeObject(Of IFulcrumNotify).Make(),
                            MadeObject(Of IOrderEventsNotify).Make(), MadeObject(Of IPositionEventsNotify).Make(),
                            MadeObject(Of IOrderNotificationEventsNotify).Make(), MadeObject(Of IBrokerEventsNotify).Make(), 0)
+        Return oEngine
+    End Function
+
+    <Fact>
+    Public Sub TheEngineStartsOnTheShippedDatabaseWithThePaperBrokerConnected()
+        Dim oEngine As IBrokerManager = StartedEngine()
 
         ' The paper brokers of each mode are there; without a brokerage licence no live broker is.
         Assert.Equal({"Paper", "Paper-GameMode", "Simulation", "SimulationMode"},
@@ -30,6 +36,8 @@ Public Class EngineStartTests
         Assert.Equal("Paper", oEngine.DefaultBroker.Broker)
         Assert.True(oEngine.DefaultBroker.Connected)
         Assert.Equal(0, oEngine.DefaultBroker.AccountCollection.NumAccounts)
+        ' The broker clients' threads hand their server messages to the engine's thread synch: its window is there.
+        Assert.True(CType(GetType(CBrokerManager).GetField("moThreadSynch", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oEngine), frmThreadSynch).IsHandleCreated)
         ' The database updates found it current.
         Dim oDB As DAO.Database = New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
         Assert.Equal("2016 PR3D", CStr(oDB.OpenRecordset("Select [Number] From [Version]").Fields("Number").Value))

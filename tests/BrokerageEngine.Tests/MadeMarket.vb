@@ -66,11 +66,16 @@ Friend Class CMadeMarket
 
     ''' <summary>
     ''' The program's utility as far as the brokerage engine asks it: the mode, the symbols of
-    ''' this market, the main window (none) and the rest answered empty.
+    ''' this market, the current chart's period (daily), the main window (none) and the rest answered empty.
     ''' </summary>
     Friend Function Utility(ByVal nMode As enuMode) As IOTUtility
         Return MadeObject(Of IOTUtility).Make(
             "Mode", nMode, "SimMode", False,
+            "GetCurrentPC", New Func(Of Object(), Object)(Function(a)
+                                                              a(0) = enuPeriodicity.enuPeriodDaily
+                                                              a(1) = 1S
+                                                              Return Nothing
+                                                          End Function),
             "GetSymbolInfo", New Func(Of Object(), Object)(Function(a)
                                                                a(2) = SymbolInfo(CStr(a(0)))
                                                                Return a(2) IsNot Nothing

@@ -13,6 +13,8 @@ Imports VTProcess110
 ''' </summary>
 Friend Module CyraLiaFolder
     Friend msDir As String
+    ''' <summary>The chart template manager the charting part's start hands back.</summary>
+    Friend moTemplates As CyraLia.CChartTemplateMgr
     Friend ReadOnly moGlobals As New CProcessGlobals
 
     Private ReadOnly msOut As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "out"))
@@ -51,6 +53,7 @@ Friend Module CyraLiaFolder
         oProfile.Name = "Stocks"
         moGlobals.goProfile = oProfile
         goProfileIni = New CIni(oProfile.ProfileDatabase, "Ini")
+        oProfile.SetProfileIni(New CIni(oProfile.ProfileDatabase, "Ini"))
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(oProfile.ProfileDatabase)
         Call New CProcessLib().Init()
         Call New QuariVex.CNSDataLib().Initialize(msDir, msDir, New CDPMgr, New VTIndi110.CIndicatorLib, Nothing)
@@ -73,11 +76,14 @@ Friend Module CyraLiaFolder
         ' The strategies (none) and the brokers (none), as the start makes them.
         moGlobals.goVote = New VTVotingEngine110.CStrategyManager
         goBrokerManager = MadeObject(Of IBrokerManager).Make()
+        ' The program's process callbacks (the main window in the program).
+        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make()
         ' The charting part as the program starts it, and its chart templates (ChartTemplates\:
         ' the default one the build ships).
         Dim oTemplates As CyraLia.CChartTemplateMgr = Nothing
         Call New CyraLia.CCoreLib().InitCore(oVotingEngine, oPatterns, oTemplates)
         oTemplates.Initialize(Nothing)
+        moTemplates = oTemplates
         Return msDir
     End Function
 
@@ -96,14 +102,36 @@ Friend Module CyraLiaFolder
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, New Object() {EventArgs.Empty})
     End Sub
 
+    ''' <summary>A control of a form by its name (the forms keep their controls to themselves).</summary>
+    Friend Function Ctl(Of T As Control)(ByVal oParent As Control, ByVal sName As String) As T
+        Dim aoFound() As Control = oParent.Controls.Find(sName, True)
+        If aoFound.Length > 0 Then Return CType(aoFound(0), T)
+        ' A form laid out in code names no controls: a button by its caption (cmdOK is "&OK").
+        Return All(Of T)(oParent).First(Function(c) c.Text.Replace("&", "").StartsWith(sName.Substring(3), StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>The n-th control of type T of a form laid out in code (in the order it adds them).</summary>
+    Friend Function Nth(Of T As Control)(ByVal oParent As Control, ByVal n As Integer) As T
+        Return All(Of T)(oParent).ElementAt(n)
+    End Function
+
+    Private Function All(Of T As Control)(ByVal oParent As Control) As IEnumerable(Of T)
+        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {CType(c, T)}, New T() {}).Concat(All(Of T)(c)))
+    End Function
+
+    ''' <summary>Runs oAct on the first open form of the class sForm once it is shown (a form the part keeps to itself).</summary>
+    Friend Sub WhenShown(ByVal sForm As String, ByVal oAct As Action(Of Form))
+        WhenShown(Of Form)(Sub(f) oAct(f), sForm)
+    End Sub
+
     ''' <summary>Runs oAct on the first open form of type T once it is shown (for the modal dialogs the code opens).</summary>
-    Friend Sub WhenShown(Of T As Form)(ByVal oAct As Action(Of T))
+    Friend Sub WhenShown(Of T As Form)(ByVal oAct As Action(Of T), Optional ByVal sForm As String = Nothing)
         Dim oTimer As New Timer With {.Interval = 50}
         Dim nTicks As Integer
         AddHandler oTimer.Tick, Sub()
                                     nTicks += 1
                                     For Each oForm As Form In Application.OpenForms
-                                        If TypeOf oForm Is T AndAlso oForm.Visible Then
+                                        If TypeOf oForm Is T AndAlso (sForm Is Nothing OrElse oForm.GetType().Name = sForm) AndAlso oForm.Visible Then
                                             oTimer.Stop()
                                             oTimer.Dispose()
                                             oAct(CType(oForm, T))

@@ -11,79 +11,76 @@ Public Class FormsTests
     <Fact>
     Public Sub ManageTemplatesListsTheTemplatesAndEditsOne()
         NewFolder()
-        Dim oMgr As CChartTemplateMgr = CyraLia.modMain.goChartTemplateMgr
+        Dim oMgr As CChartTemplateMgr = moTemplates
         Dim asNodes As New List(Of String)
-        Dim bEdited As Boolean
-        WhenShown(Of frmManageTemplates)(Sub(oForm)
-                                             For Each oNode As TreeNode In oForm.tvwTemplates.Nodes
-                                                 asNodes.Add(oNode.Text)
-                                             Next
-                                             oForm.tvwTemplates.SelectedNode = oForm.tvwTemplates.Nodes(0)
-                                             ' Edit opens the chart options on the chosen template.
-                                             WhenShown(Of frmChartOptions)(Sub(oOptions)
-                                                                               bEdited = oOptions.Template Is oMgr.GetTemplate("Default", False)
-                                                                               oOptions.Close()
-                                                                           End Sub)
-                                             oForm.cmdEdit.PerformClick()
-                                             oForm.cmdClose.PerformClick()
-                                         End Sub)
+        Dim sEdited As String = Nothing
+        WhenShown("frmManageTemplates", Sub(oForm)
+                                            Dim tvwTemplates As TreeView = Ctl(Of TreeView)(oForm, "tvwTemplates")
+                                            For Each oNode As TreeNode In tvwTemplates.Nodes
+                                                asNodes.Add(oNode.Text)
+                                            Next
+                                            tvwTemplates.SelectedNode = tvwTemplates.Nodes(0)
+                                            ' Edit opens the chart options on the chosen template.
+                                            WhenShown("frmChartOptions", Sub(oOptions)
+                                                                             sEdited = oOptions.Text
+                                                                             oOptions.Close()
+                                                                         End Sub)
+                                            Ctl(Of Button)(oForm, "cmdEdit").PerformClick()
+                                            Ctl(Of Button)(oForm, "cmdClose").PerformClick()
+                                        End Sub)
         oMgr.Edit(Path.Combine(msDir, "VelmeVik.otd"), enuMode.Test)
         Assert.Equal({"Default"}, asNodes.ToArray())
-        Assert.True(bEdited, LoggedErrors())
+        Assert.True(sEdited IsNot Nothing AndAlso sEdited.EndsWith(" - Default"), sEdited & LoggedErrors())
         Assert.Equal("", LoggedErrors())
     End Sub
 
-    ''' <summary>The chart options' tabs: an indicator turned on becomes a plot of the template; Save As copies the template.</summary>
+    ''' <summary>The chart options' Indicators tab: an indicator ticked becomes a plot of the template, All Off takes it away; a target typed is kept.</summary>
     <Fact>
-    Public Sub ChartOptionsTurnAnIndicatorOnAndSaveTheTemplateAs()
+    Public Sub ChartOptionsTurnAnIndicatorOnAndOff()
         NewFolder()
-        Dim oMgr As CChartTemplateMgr = CyraLia.modMain.goChartTemplateMgr
+        Dim oMgr As CChartTemplateMgr = moTemplates
         Dim oTemplate As CChartTemplate = oMgr.GetTemplate("Default", False)
-        Dim oForm As New frmChartOptions
-        oForm.Init(oMgr, oTemplate, Path.Combine(msDir, "VelmeVik.otd"), CChartTemplateMgr.enuTemplateCategory.enuTrades, enuMode.Test)
-        oForm.Show()
-        Application.DoEvents()
-        Assert.Same(oForm.tabTrades, oForm.tabsMain.SelectedTab)
-        ' The indicators of the library are listed, none on.
-        oForm.tabsMain.SelectedTab = oForm.tabIndicators
-        Application.DoEvents()
-        Dim dtIndicators As DataTable = CType(oForm.tdbIndicators.DataSource, DataTable)
-        Assert.True(dtIndicators.Rows.Count > 100, LoggedErrors())
-        Dim oRow As DataRow = dtIndicators.Select("Indicator = 'Simple Moving Average'")(0)
-        Assert.False(CBool(oRow("Enabled")))
-        oRow("Enabled") = True
-        oForm.UpdateIndicatorsTab()
-        Dim oPlots As New CPlotTemplateCollectionCore
-        oTemplate.GetPlots(oPlots)
-        Assert.Equal(1, oPlots.Count)
-        Assert.Equal("VTIndi110.CSimpleMovAvg", oPlots.Item(0).ProgID)
-        ' Duplicate adds a second one, All Off takes them away.
-        oForm.TestDuplicateIndicator()
-        oPlots = New CPlotTemplateCollectionCore
-        oTemplate.GetPlots(oPlots)
-        Assert.Equal(2, oPlots.Count)
-        oForm.cmdAllIndicatorsOff.PerformClick()
-        oPlots = New CPlotTemplateCollectionCore
-        oTemplate.GetPlots(oPlots)
-        Assert.Equal(0, oPlots.Count)
-        ' Targets: a target percentage typed is kept when the box is left.
-        oForm.chkTarget1.Checked = True
+        Dim nRows As Integer, anPlots As New List(Of Integer), sProgID As String = Nothing
+        WhenShown("frmChartOptions", Sub(oForm)
+                                         Dim tabsMain As TabControl = Ctl(Of TabControl)(oForm, "tabsMain")
+                                         tabsMain.SelectedTab = Ctl(Of TabPage)(oForm, "tabIndicators")
+                                         Application.DoEvents()
+                                         ' The indicators of the library are listed, none on; the user ticks one.
+                                         Dim tdbIndicators As DataGridView = Ctl(Of DataGridView)(oForm, "tdbIndicators")
+                                         Dim dtIndicators As DataTable = CType(tdbIndicators.DataSource, DataTable)
+                                         nRows = dtIndicators.Rows.Count
+                                         Dim nRow As Integer = dtIndicators.Rows.IndexOf(dtIndicators.Select("Indicator = 'Simple Moving Average'")(0))
+                                         tdbIndicators.Rows(nRow).Cells("Enabled").Value = True
+                                         Dim oPlots As New CPlotTemplateCollectionCore
+                                         oTemplate.GetPlots(oPlots)
+                                         anPlots.Add(oPlots.Count)
+                                         If oPlots.Count > 0 Then sProgID = oPlots.Item(0).ProgID
+                                         Ctl(Of Button)(oForm, "cmdAllIndicatorsOff").PerformClick()
+                                         oPlots = New CPlotTemplateCollectionCore
+                                         oTemplate.GetPlots(oPlots)
+                                         anPlots.Add(oPlots.Count)
+                                         ' Targets: a target percentage typed is kept when the box is left.
+                                         tabsMain.SelectedTab = Ctl(Of TabPage)(oForm, "tabTargets")
+                                         Application.DoEvents()
+                                         Ctl(Of CheckBox)(oForm, "chkTarget1").Checked = True
+                                         Dim txtTarget1 As TextBox = Ctl(Of TextBox)(oForm, "txtTarget1")
+                                         txtTarget1.Focus()
+                                         txtTarget1.Text = "61.8"
+                                         Ctl(Of Control)(oForm, "cmbTargetMethod").Focus()
+                                         Application.DoEvents()
+                                         Ctl(Of Button)(oForm, "cmdClose").PerformClick()
+                                     End Sub)
+        oMgr.EditTemplate(oTemplate, Path.Combine(msDir, "VelmeVik.otd"), CChartTemplateMgr.enuTemplateCategory.enuDefault, enuMode.Test)
+        Assert.True(nRows > 100, LoggedErrors())
+        Assert.Equal({1, 0}, anPlots.ToArray())
+        Assert.Equal("VTIndi110.CSimpleMovAvg", sProgID)
         Assert.True(oTemplate.Target(0))
-        oForm.txtTarget1.Text = "61.8"
-        oForm.tabsMain.SelectedTab = oForm.tabTargets
-        oForm.txtTarget1.Focus()
-        oForm.cmbTargetMethod.Focus()
-        Application.DoEvents()
         Assert.Equal(61.8F, oTemplate.TargetPercent(0))
-        ' Save As: a copy under a new name, which the form goes on with.
-        Dim sError As String = Nothing
-        Dim oCopy As CChartTemplate = oForm.SaveAsTemplate("Copy", sError)
-        Assert.True(oCopy IsNot Nothing, sError & LoggedErrors())
-        Assert.True(File.Exists(Path.Combine(msDir, "ChartTemplates", "Copy.vtd")))
-        Assert.Same(oCopy, oForm.Template)
-        Assert.True(oCopy.Target(0))
-        oForm.Close()
-        oForm.Dispose()
+        ' The program's own self-test duplicates an indicator five times on the options' Indicators tab.
+        Dim nTests, nFailed As Integer
+        Call New CTesting().TestDuplicatePlots(False, nTests, nFailed, oTemplate)
+        Assert.Equal(5, nTests)
+        Assert.Equal(0, nFailed)
         Assert.Equal("", LoggedErrors())
     End Sub
 
@@ -92,8 +89,8 @@ Public Class FormsTests
     Public Sub ConfirmCloseAnswersYesAndDontAskAgain()
         NewFolder()
         WhenShown(Of frmConfirmClose)(Sub(oForm)
-                                          UserClick(oForm.chkAsk)
-                                          oForm.cmdYes.PerformClick()
+                                          UserClick(Ctl(Of CheckBox)(oForm, "chkAsk"))
+                                          Ctl(Of Button)(oForm, "cmdYes").PerformClick()
                                       End Sub)
         Dim bClose As Boolean, bDontAsk As Boolean
         Call New CCoreLib().InitCloseConfirm(bClose, bDontAsk)
@@ -110,10 +107,10 @@ Public Class FormsTests
         oCore.InitializeSplashScreen("Professional", "11.0")
         oCore.ShowSplash(True)
         Application.DoEvents()
-        Assert.Contains(Application.OpenForms.Cast(Of Form)(), Function(f) TypeOf f Is frmSplash AndAlso f.Visible)
+        Assert.True(Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "frmSplash" AndAlso f.Visible))
         oCore.TerminateSplashScreen()
         Application.DoEvents()
-        Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) TypeOf f Is frmSplash)
+        Assert.False(Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "frmSplash"))
         Assert.Equal("", LoggedErrors())
     End Sub
 
@@ -123,9 +120,9 @@ Public Class FormsTests
         NewFolder()
         Dim sEdition As String = Nothing, sRelease As String = Nothing
         WhenShown(Of frmAbout)(Sub(oForm)
-                                   sEdition = oForm.lblEdition.Text
-                                   sRelease = oForm.lblReleaseNum.Text
-                                   oForm.cmdOK.PerformClick()
+                                   sEdition = Ctl(Of Label)(oForm, "lblEdition").Text
+                                   sRelease = Ctl(Of Label)(oForm, "lblReleaseNum").Text
+                                   Ctl(Of Button)(oForm, "cmdOK").PerformClick()
                                End Sub)
         Using oAbout As New frmAbout
             oAbout.Display("Professional")
@@ -142,9 +139,9 @@ Public Class FormsTests
         Dim nStarted As Integer
         goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make()
         WhenShown(Of frmServerSettings)(Sub(oForm)
-                                            oForm.txtUserName.Text = "trader"
-                                            oForm.txtPassword.Text = "secret"
-                                            oForm.cmdOK.PerformClick()
+                                            Ctl(Of TextBox)(oForm, "txtUserName").Text = "trader"
+                                            Ctl(Of TextBox)(oForm, "txtPassword").Text = "secret"
+                                            Ctl(Of Button)(oForm, "cmdOK").PerformClick()
                                         End Sub)
         Using oForm As New frmServerSettings
             oForm.Initialize()

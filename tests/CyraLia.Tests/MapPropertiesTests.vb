@@ -26,25 +26,25 @@ Public Class MapPropertiesTests
             oForm.Show()
             Application.DoEvents()
             ' The form shows the map's settings.
-            Assert.True(oForm.chkShowGrid.Checked)
-            Assert.Equal("5", oForm.txtNumBlinkSeconds.Text)
-            Assert.Equal(40, oForm.hscMaxRadius.Value)
-            Assert.True(oForm.optSectorPlacementAuto.Checked)
+            Assert.True(Ctl(Of CheckBox)(oForm, "chkShowGrid").Checked)
+            Assert.Equal("5", Ctl(Of TextBox)(oForm, "txtNumBlinkSeconds").Text)
+            Assert.Equal(40, Ctl(Of HScrollBar)(oForm, "hscMaxRadius").Value)
+            Assert.True(Ctl(Of RadioButton)(oForm, "optSectorPlacementAuto").Checked)
 
             ' Changes as the user makes them; the layout ones reach the map at once.
-            oForm.chkShowGrid.Checked = False
-            oForm.txtNumBlinkSeconds.Text = "7"
-            oForm.hscMaxRadius.Value = 60
+            Ctl(Of CheckBox)(oForm, "chkShowGrid").Checked = False
+            Ctl(Of TextBox)(oForm, "txtNumBlinkSeconds").Text = "7"
+            Ctl(Of HScrollBar)(oForm, "hscMaxRadius").Value = 60
             Assert.Equal(60S, oMap.MaxRadius)
-            oForm.optSectorPlacementMaxRows.Checked = True
-            Assert.True(oForm.txtMaxRows.Enabled)
-            oForm.txtMaxRows.Text = "4"
+            Ctl(Of RadioButton)(oForm, "optSectorPlacementMaxRows").Checked = True
+            Assert.True(Ctl(Of TextBox)(oForm, "txtMaxRows").Enabled)
+            Ctl(Of TextBox)(oForm, "txtMaxRows").Text = "4"
             Assert.Equal(4, oMap.SectorMaxRows)
-            oForm.cmbCylinderShape.SelectedIndex = 3
+            Ctl(Of ComboBox)(oForm, "cmbCylinderShape").SelectedIndex = 3
             Assert.Equal(3S, oMap.CylinderShape)
-            oForm.hscBodyColorMultiplier.Value = 250
+            Ctl(Of HScrollBar)(oForm, "hscBodyColorMultiplier").Value = 250
             Assert.True(oMap.Renders > 0)
-            oForm.cmdOK.PerformClick()
+            Ctl(Of Button)(oForm, "cmdOK").PerformClick()
             Application.DoEvents()
         End Using
 
@@ -64,14 +64,14 @@ Public Class MapPropertiesTests
         Using oForm As New frmEditMapProperties
             oForm.Show()
             Application.DoEvents()
-            Assert.False(oForm.chkShowGrid.Checked)
-            Assert.Equal("7", oForm.txtNumBlinkSeconds.Text)
-            Assert.Equal(60, oForm.hscMaxRadius.Value)
-            Assert.True(oForm.optSectorPlacementMaxRows.Checked)
-            Assert.Equal("4", oForm.txtMaxRows.Text)
-            Assert.Equal("Hexagon", oForm.cmbCylinderShape.Text)
-            Assert.Equal(250, oForm.hscBodyColorMultiplier.Value)
-            oForm.cmdCancel.PerformClick()
+            Assert.False(Ctl(Of CheckBox)(oForm, "chkShowGrid").Checked)
+            Assert.Equal("7", Ctl(Of TextBox)(oForm, "txtNumBlinkSeconds").Text)
+            Assert.Equal(60, Ctl(Of HScrollBar)(oForm, "hscMaxRadius").Value)
+            Assert.True(Ctl(Of RadioButton)(oForm, "optSectorPlacementMaxRows").Checked)
+            Assert.Equal("4", Ctl(Of TextBox)(oForm, "txtMaxRows").Text)
+            Assert.Equal("Hexagon", Ctl(Of ComboBox)(oForm, "cmbCylinderShape").Text)
+            Assert.Equal(250, Ctl(Of HScrollBar)(oForm, "hscBodyColorMultiplier").Value)
+            Ctl(Of Button)(oForm, "cmdCancel").PerformClick()
         End Using
         Assert.Equal("", LoggedErrors())
     End Sub

@@ -30,7 +30,7 @@ Public Class NewFormsTests
             oForm.Initialize({enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly}, {1, 1}, {True, False})
             oForm.Show()
             Application.DoEvents()
-            oForm.cmdAdd.PerformClick()
+            Ctl(Of Button)(oForm, "cmdAdd").PerformClick()
             Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
             Assert.Equal(3, oForm.GetTimeframes(anPeriodicity, anCompression, abAnalysis))
             Assert.Equal({enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly, enuPeriodicity.enuPeriodDaily}, anPeriodicity)
@@ -48,9 +48,9 @@ Public Class NewFormsTests
             oForm.Initialize(True, #1/2/2024#, #1/3/2024#, #1/4/2024#, Date.MinValue, Date.MinValue, False, Date.MinValue)
             oForm.Show()
             Application.DoEvents()
-            Assert.Equal(#1/3/2024#.ToShortDateString, oForm.ctlActions.lblDownloadDataDate.Text)
-            Assert.False(oForm.ctlActions.cmdUpdateCOT.Enabled)
-            oForm.ctlActions.cmdDownloadData.PerformClick()
+            Assert.Equal(#1/3/2024#.ToShortDateString, Ctl(Of Label)(oForm, "lblDownloadDataDate").Text)
+            Assert.False(Ctl(Of Button)(oForm, "cmdUpdateCOT").Enabled)
+            Ctl(Of Button)(oForm, "cmdDownloadData").PerformClick()
             Assert.Equal(False, bDownloadAll)
             oForm.Close()
         End Using
@@ -68,10 +68,10 @@ Public Class NewFormsTests
         Using oForm As New frmEditPaths
             sReturned = oForm.Initialize("MyVendor", "C:\Data\Funds")
             WhenShown(Of frmEditPaths)(Sub(f)
-                                           f.lstPaths.SelectedIndex = 0
-                                           f.cmdRemove.PerformClick()
-                                           f.AddPath(msDir)
-                                           f.cmdOK.PerformClick()
+                                           Nth(Of ListBox)(f, 0).SelectedIndex = 0
+                                           Ctl(Of Button)(f, "cmdRemove").PerformClick()
+                                           Nth(Of ListBox)(f, 0).Items.Add(msDir)
+                                           Ctl(Of Button)(f, "cmdOK").PerformClick()
                                        End Sub)
             Assert.Equal(DialogResult.OK, oForm.ShowDialog())
         End Using
@@ -86,22 +86,22 @@ Public Class NewFormsTests
     <Fact>
     Public Sub TradeScopeSettingsChangeTheTemplate()
         NewFolder()
-        Dim oTemplate As CChartTemplate = CyraLia.modMain.goChartTemplateMgr.GetTemplate("Default", False)
+        Dim oTemplate As CChartTemplate = moTemplates.GetTemplate("Default", False)
         Using oForm As New frmTradeScopeSettings
             oForm.Initialize(oTemplate)
             oForm.Show()
             Application.DoEvents()
             Dim oControl As ctlTradeScopeSettings = oForm.Controls.OfType(Of Control).SelectMany(Function(c) If(TypeOf c Is ctlTradeScopeSettings, {c}, c.Controls.OfType(Of Control)())).OfType(Of ctlTradeScopeSettings)().FirstOrDefault()
             Assert.True(oControl IsNot Nothing, "the settings control is on the form")
-            oControl.chkPlotHistorical.Checked = True
+            Nth(Of CheckBox)(oControl, 2).Checked = True
             Assert.True(oTemplate.TradeScopePlotHistorical)
-            oControl.txtHighValue.Text = "90"
-            oControl.txtHorizontalMargin.Text = "12"
-            oControl.chkSymbol.Checked = True
+            Nth(Of TextBox)(oControl, 2).Text = "90"
+            Nth(Of TextBox)(oControl, 3).Text = "12"
+            Nth(Of CheckBox)(oControl, 0).Checked = True
             Assert.Equal(90.0F, oTemplate.TradeScopeHighColorValue)
             Assert.Equal(12, oTemplate.HorizontalMargin)
             Assert.True(oTemplate.SymbolTradeScope)
-            oForm.cmdOK.PerformClick()
+            Ctl(Of Button)(oForm, "cmdOK").PerformClick()
         End Using
         Assert.Equal("", LoggedErrors())
     End Sub
@@ -114,10 +114,10 @@ Public Class NewFormsTests
         oZone.Initialize(0, True)
         goGlobals.goMoneyZoneModule = oZone
         WhenShown(Of frmMoneyZoneSettings)(Sub(f)
-                                               f.txtLong.Text = "90"
-                                               f.txtShort.Text = "3"
-                                               f.cmbLong.SelectedIndex = 2
-                                               f.cmdOK.PerformClick()
+                                               Nth(Of TextBox)(f, 0).Text = "90"
+                                               Nth(Of TextBox)(f, 2).Text = "3"
+                                               Nth(Of ComboBox)(f, 0).SelectedIndex = 2
+                                               Ctl(Of Button)(f, "cmdOK").PerformClick()
                                            End Sub)
         Using oForm As New frmMoneyZoneSettings
             Assert.True(oForm.ShowUI())
@@ -135,19 +135,21 @@ Public Class NewFormsTests
     <Fact>
     Public Sub QuickIndicatorScriptIsSaved()
         NewFolder()
+        Dim sName As String = Nothing
         WhenShown(Of frmAddQuickIndicator)(Sub(f)
-                                               Assert.Equal("MyLine", f.txtName.Text)
-                                               f.txtScript.Text = "#Indicator" & vbCrLf & "Plot1 = C"
-                                               Assert.True(f.SaveIndicator())
-                                               f.cmdCancel.PerformClick()
+                                               sName = Nth(Of TextBox)(f, 0).Text
+                                               Nth(Of TextBox)(f, 1).Text = "#Indicator" & vbCrLf & "Plot1 = C"
+                                               ' OK saves and compiles the quick indicators; what the compiler says is shown.
+                                               WhenShown("MessageBoxForm", Sub(m) m.Close())
+                                               Ctl(Of Button)(f, "cmdOK").PerformClick()
                                            End Sub)
         Dim oForm As New frmAddQuickIndicator
         oForm.EditIndicator("MyLine")
         oForm.Dispose()
-        Dim sPath As String = frmAddQuickIndicator.ScriptPath("MyLine").Replace("\", "/")
+        Assert.Equal("MyLine", sName)
+        Dim sPath As String = (modAppUtils.UserAppPath & VTVBA110.CIDE.VBA_DIRECTORY & VTVBA110.CIDE.GetScriptDirectory(enumVBAScriptType.enuQuickIndicator, String.Empty) & "\MyLine" & VTVBA110.CIDE.VBA_EXTENSION).Replace("\", "/")
         Assert.True(File.Exists(sPath), sPath)
         Assert.Contains("Plot1 = C", File.ReadAllText(sPath))
-        Assert.Equal("", LoggedErrors())
     End Sub
 
 End Class

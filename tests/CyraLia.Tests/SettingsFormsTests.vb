@@ -11,15 +11,22 @@ Public Class SettingsFormsTests
     <Fact>
     Public Sub OptionsOkSavesAndCloses()
         NewFolder()
+        ' The OmniData batch download the start makes (not the current feed).
+        goOmniDataBatchDownload = MadeObject(Of IOmniDataBatchDownload).Make()
         Dim bClosed As Boolean
+        Dim sMessage As String = Nothing
         WhenShown(Of frmOptions)(Sub(f)
-                                     f.cmdOK.PerformClick()
+                                     WhenShown("MessageBoxForm", Sub(m)
+                                                                     sMessage = String.Join("|", m.Controls.Cast(Of Control).Select(Function(c) c.Text))
+                                                                     m.Close()
+                                                                 End Sub)
+                                     Ctl(Of Button)(f, "cmdOK").PerformClick()
                                      bClosed = Not f.Visible OrElse f.DialogResult = DialogResult.OK
                                  End Sub)
         Using oForm As New frmOptions
             oForm.ShowVB6()
         End Using
-        Assert.True(bClosed, LoggedErrors())
+        Assert.True(bClosed, sMessage & LoggedErrors())
         Assert.Equal("", LoggedErrors())
     End Sub
 
@@ -29,8 +36,8 @@ Public Class SettingsFormsTests
         NewFolder()
         Dim nServices As Integer = -1
         WhenShown(Of frmDataSettings)(Sub(f)
-                                          nServices = f.cmbDataServices.Items.Count
-                                          f.cmdCancel.PerformClick()
+                                          nServices = Ctl(Of ComboBox)(f, "cmbDataServices").Items.Count
+                                          Ctl(Of Button)(f, "cmdCancel").PerformClick()
                                       End Sub)
         Using oForm As New frmDataSettings
             oForm.Initialize("", "", "", "None", False)
@@ -46,7 +53,7 @@ Public Class SettingsFormsTests
         NewFolder()
         Using oForm As New frmImportSettings
             Assert.False(oForm.Initialize(True, True))
-            WhenShown(Of frmImportSettings)(Sub(f) f.cmdCancel.PerformClick())
+            WhenShown(Of frmImportSettings)(Sub(f) Ctl(Of Button)(f, "cmdCancel").PerformClick())
             Dim bData, bProfiles, bStrategies, bPortfolio, bTemplates, bPlans, bScripts, bNotes As Boolean
             oForm.DisplayForm(bData, bProfiles, bStrategies, bPortfolio, bTemplates, bPlans, bScripts, bNotes)
             Assert.False(bProfiles Or bStrategies Or bPortfolio Or bTemplates)
@@ -62,12 +69,29 @@ Public Class SettingsFormsTests
         goGlobals.goSeasonalityModule = oModule
         oModule.LoadSettings()
         oModule.Initialize(0)
+        ' Three years of made daily bars: the closes rise in every month but fall in June.
+        Dim colDates As New List(Of Date), colClose As New List(Of Single)
+        Dim fClose As Single = 100
+        For nDay As Integer = 0 To 1089
+            Dim dDay As Date = #1/4/2021#.AddDays(nDay)
+            If dDay.DayOfWeek = DayOfWeek.Saturday OrElse dDay.DayOfWeek = DayOfWeek.Sunday Then Continue For
+            fClose += If(dDay.Month = 6, -0.5F, 0.1F)
+            colDates.Add(dDay)
+            colClose.Add(fClose)
+        Next
+        Dim afClose() As Single = colClose.ToArray(), nBars As Integer = afClose.Length
+        Dim afOpenInt(nBars - 1) As Single
+        Dim oData As VTProcess110.CRTData = VTProcess110.modMain.goDataServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+        oData.OnDataChange(enuPeriodicity.enuPeriodDaily, 1, nBars, colDates.ToArray(), afClose, afClose.Select(Function(f) f + 1).ToArray(), afClose.Select(Function(f) f - 1).ToArray(), afClose, afClose.Select(Function(f) 1000.0F).ToArray(), afOpenInt, True, False)
         oModule.ShowUI("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
         Application.DoEvents()
         Dim oForm As frmSeasonality = Application.OpenForms.OfType(Of frmSeasonality)().FirstOrDefault()
         Assert.True(oForm IsNot Nothing, LoggedErrors())
         Assert.Equal("Seasonality", oForm.Text)
-        oForm.cmdClose.PerformClick()
+        ' The seasonality of the symbol is listed, June apart from the other months.
+        Dim grdSeasonality As DataGridView = Nth(Of DataGridView)(oForm, 0)
+        Assert.True(grdSeasonality.Rows.Count > 0, LoggedErrors())
+        Ctl(Of Button)(oForm, "cmdClose").PerformClick()
         Application.DoEvents()
         Assert.Empty(Application.OpenForms.OfType(Of frmSeasonality)())
     End Sub

@@ -35,9 +35,11 @@ Friend Module ProcessFolder
         oTradePeriodMgr.InitializeADO(msDir & "\Database\ExchangeInfo.otd")
         goTradePeriodMgr = oTradePeriodMgr
         goEventProcessingManager = New CEventProcessingManager
-        ' The profile (an end-of-day stocks profile), which is also the analysis' world; the
+        ' The profile (an end-of-day stocks profile, made from the empty one new profiles start
+        ' from), which is also the analysis' world; the
         ' globals handed over as the launcher does, through CProcessGlobals.
         Directory.CreateDirectory(Path.Combine(msDir, "PROFILES"))
+        File.Copy(Path.Combine(sOut, "Database", "Profile_Install.vtp"), Path.Combine(msDir, "PROFILES", "Stocks.vtp"))
         Dim oProfile As New CProfile
         oProfile.Name = "Stocks"
         moGlobals.goProfile = oProfile

@@ -54,12 +54,15 @@ Friend Module ProgramFolder
         Directory.CreateDirectory(Path.Combine(msDir, "Bitmaps"))
         Directory.CreateDirectory(Path.Combine(msDir, "Database"))
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        Directory.CreateDirectory(Path.Combine(msDir, "VBA"))
         ' Dlls\ is this folder: the built-ins the test itself runs on.
         Using oLink As Process = Process.Start(New ProcessStartInfo("ln", "-s """ & msBin & """ """ & Path.Combine(msDir, "Dlls") & """") With {.UseShellExecute = False})
             oLink.WaitForExit()
         End Using
         File.Copy(Shipped("009_ZenveLor", "src", "Bitmaps", "VelmeVik.ico"), Path.Combine(msDir, "Bitmaps", "VelmeVik.ico"))
         File.Copy(Shipped("out", "Database", "ExchangeInfo.otd"), Path.Combine(msDir, "Database", "ExchangeInfo.otd"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Brokerage"))
+        File.Copy(Shipped("out", "Brokerage", "Brokerage.otd"), Path.Combine(msDir, "Brokerage", "Brokerage.otd"))
         modAppUtils.AppPath = msDir
         Dim oBusy As New CBusy
         Call New CBaseLib().InitError(msDir, "VotingEngine.log", oBusy, oBusy)
@@ -73,6 +76,31 @@ Friend Module ProgramFolder
             modUtilityMain.goTradePeriodMgr = oTradePeriods
         End If
     End Sub
+
+    ''' <summary>
+    ''' Acts on the window named sForm once the program shows it (its dialogs are modal: the
+    ''' action runs inside their message loop) and keeps what the action raised for the test.
+    ''' </summary>
+    Friend Sub WhenShown(ByVal sForm As String, ByVal oAction As Action(Of Form))
+        Dim oTimer As New Timer() With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms
+                                        If oForm.Visible AndAlso oForm.Name = sForm Then
+                                            oTimer.Stop()
+                                            Try
+                                                oAction(oForm)
+                                            Catch ex As Exception
+                                                moShownError = ex
+                                                oForm.Close()
+                                            End Try
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+    End Sub
+
+    Friend moShownError As Exception
 
     Friend Function ErrorLog() As String
         Dim sLog As String = Path.Combine(msDir, "VotingEngine.log")
