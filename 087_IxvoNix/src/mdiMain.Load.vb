@@ -2,17 +2,15 @@ Option Strict Off
 Option Explicit On
 
 ''' <summary>
-''' The main window loads once. Under Mono a window raises Load again each time its handle is
-''' made anew, and mdiMain's handle is: its Load hides it (it isn't in the task bar), and the
-''' launcher then shows it, from within that Load. The start (mdiMain_Load) runs once, as on
-''' Windows.
+''' The main window is in the task bar from when its handle is made, as ShowForm puts it once
+''' the program runs. Under Mono a change of ShowInTaskbar makes the window's handle anew: that
+''' raised Load (the start) a second time, from within the first, and left the pointer on the old
+''' handle, so that the first mouse move over the window failed.
 ''' </summary>
 Partial Public Class mdiMain
-    Private mbLoaded As Boolean
 
-    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        If mbLoaded Then Exit Sub
-        mbLoaded = True
-        MyBase.OnLoad(e)
+    Protected Overrides Sub CreateHandle()
+        ShowInTaskbar = True
+        MyBase.CreateHandle()
     End Sub
 End Class

@@ -664,6 +664,7 @@ Partial Public Class CVTLaunch
         If moMain Is Nothing Then Exit Sub
         moMain.UI.SetProfileCaption(goProfile.Name, goProfile.ProfileDatabase, True)
         moMain.UI.UpdateRecentFileList(goProfile.ProfileDatabase)
+        moMain.OpenProfileCharts()
     End Sub
 
     ''' <summary>Where another product of the maker is installed (its settings' InstallPath).</summary>

@@ -174,6 +174,7 @@ Partial Public Class CVTLaunch
         moCoreLib.InitError(AppPath, LOG_FILE, moBusy, moBusy)
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
+        goEasySetupManager.Load(AppPath & "EasySetups")
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
@@ -209,6 +210,8 @@ Partial Public Class CVTLaunch
         goProfileIni = New CIni(goProfile.ProfileDatabase, "Ini")
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(goProfile.ProfileDatabase)
         CWorld.CreateTables(goGlobals.gdbProfile)
+        ' The profile's pattern settings (its Ini and CustomPatterns tables).
+        moPatternManager.LoadSettings(goProfile.ProfileDatabase)
         goWorld = New CWorld(goProfile, Me)
         ' The profile's results database (Results\name.otr), which the strategies keep their results in.
         goGlobals.Utility.InitializeResults(goProfile.Name)

@@ -124,7 +124,7 @@ Partial Public Class CVTMain
     ''' The profile's charts as they were left (the Charts section of its settings), else one chart
     ''' of the profile's first symbol.
     ''' </summary>
-    Private Sub OpenProfileCharts()
+    Friend Sub OpenProfileCharts()
         Dim nCharts As Integer = goProfileIni.LoadData(INI_SECT_CHARTS, "Count", 0)
         Dim tSymbol As tSymbol
         For nChart As Integer = 1 To nCharts

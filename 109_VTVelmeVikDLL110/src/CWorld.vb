@@ -37,8 +37,8 @@ Public Class CWorld
         For Each oTable As DAO.TableDef In oDB.TableDefs
             If String.Compare(oTable.Name, TABLE_FOCUSLIST, True) = 0 Then Exit Sub
         Next
-        oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(50), [Country] TEXT(10), [Exchange] TEXT(50), [Type] SHORT, [Name] TEXT(255), " &
-                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [DataSource] TEXT(50), [DataPath] TEXT(255))")
+        oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(50), [Country] TEXT(10), [Exchange] TEXT(50), [Type] SHORT, [Name] TEXT(255), [BaseSymbol] TEXT(50), " &
+                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [WatchList] BIT, [DataSource] TEXT(50), [DataPath] TEXT(255))")
     End Sub
 
     ''' <summary>The focus list's rows as symbols (sGroup from NVIndustry).</summary>
@@ -170,9 +170,9 @@ Public Class CWorld
         bSymbolAlreadyExists = ReadSymbols(" WHERE [Symbol] = [par1] AND [Country] = [par2] AND [Exchange] = [par3]", sSymbol, sCountry, sExchange).Count > 0
         If bSymbolAlreadyExists Then Return False
         bGroupAdded = Len(sGroup) > 0 AndAlso Not GroupExists(sGroup)
-        Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath]) " &
-              "VALUES ([par1], [par2], [par3], [par4], [par5], [par6], [par7], [par8], [par9])",
-              {sSymbol, sCountry, sExchange, nType, sName, sGroup, nTradeSession, sDataSource, sDataPath}).Execute()
+        Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath], [BaseSymbol], [WatchList]) " &
+              "VALUES ([par1], [par2], [par3], [par4], [par5], [par6], [par7], [par8], [par9], [par10], 0)",
+              {sSymbol, sCountry, sExchange, nType, sName, sGroup, nTradeSession, sDataSource, sDataPath, sBaseSymbol}).Execute()
         If bUpdateWorld Then UpdateWorld(True)
         Return True
     End Function

@@ -9,6 +9,6 @@ INSERT INTO [Ini] ([Section], [Item], [Type], [DataString]) VALUES ('Description
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Time Periods', 'FixedMarketDate', 1, -1);
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataDate]) VALUES ('Time Periods', 'MarketDate', 2, '2023-12-29 16:00:00');
 
-INSERT INTO [FocusList] VALUES ('ACME', 'US', 'NASDAQ', 1, 'Acme Made Industries', 'Made', 0, 'CSV', 'Data\ACME.csv');
+INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath]) VALUES ('ACME', 'US', 'NASDAQ', 1, 'Acme Made Industries', 'Made', 0, 'CSV', 'Data\ACME.csv');
 
 COMMIT;

@@ -9,10 +9,17 @@ CREATE TABLE [Ini] ([Section] TEXT(255) NOT NULL COLLATE NOCASE, [Item] TEXT(255
     [DataCurrency] CURRENCY, [DataBlob] LONGBLOB, CONSTRAINT [PrimaryKey] PRIMARY KEY ([Section], [Item]));
 
 CREATE TABLE [FocusList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(10) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [Type] SMALLINT, [Name] TEXT(255) COLLATE NOCASE,
-    [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE);
+    [BaseSymbol] TEXT(50) COLLATE NOCASE, [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [WatchList] BIT NOT NULL DEFAULT 0, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE);
 
 CREATE TABLE [PeriodSettings] ([Periodicity] SMALLINT, [Compression] SMALLINT, [BasePeriodicity] SMALLINT, [BaseCompression] SMALLINT,
     [AdvisorThresholdPct] REAL, [votingTolerance] REAL, [enableGoodSys] SMALLINT, [maxGoodSys] SMALLINT, [MinSigForGoodSys] SMALLINT,
     [Use] SMALLINT, [Bars] INT, [LastBars] INT, [Description] TEXT(255) COLLATE NOCASE, [Parameters] LONGTEXT);
+
+-- Columns: the focus list's columns (Class I an indicator column, S a signal one; its place in the
+-- list of each profile type, FL and FLEasy), which the analysis computes per symbol. Empty: none.
+CREATE TABLE [Columns] ([Class] TEXT(1), [ProfileMode] TEXT(1), [Period] TEXT(1), [Field] TEXT(64) COLLATE NOCASE, [ColName] TEXT(64),
+    [Column] TEXT(64) COLLATE NOCASE, [Description] TEXT(255), [Memo] LONGTEXT, [Width] INT, [DataType] SMALLINT, [DataWidth] INT,
+    [Stocks] SMALLINT, [StocksFL] SMALLINT, [StocksFLEasy] SMALLINT, [Futures] SMALLINT, [FuturesFL] SMALLINT, [FuturesFLEasy] SMALLINT,
+    [Funds] SMALLINT, [FundsFL] SMALLINT, [FundsFLEasy] SMALLINT, [RequiredFL] SMALLINT, [NirvSys] SMALLINT);
 
 COMMIT;

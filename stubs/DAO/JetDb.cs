@@ -409,7 +409,7 @@ namespace JetSqlite
                     Name = (string)c[1],
                     Decl = Convert.ToString(c[2]),
                     NotNull = Convert.ToInt64(c[3]) != 0,
-                    Default = c[4] is DBNull ? null : Convert.ToString(c[4]),
+                    Default = c[4] is DBNull || (Convert.ToString(c[2]) == "BIT" && "FALSE".Equals(c[4])) ? null : Convert.ToString(c[4]),
                 };
                 long pkPos = Convert.ToInt64(c[5]);
                 if (pkPos > 0) pk.Add(pkPos, col.Name);
@@ -447,6 +447,7 @@ namespace JetSqlite
             string s = JetSql.Quote(c.Name) + " " + c.Decl;
             if (c.NotNull) s += " NOT NULL";
             if (c.Default != null) s += " DEFAULT " + c.Default;
+            else if (c.Decl == "BIT") s += " DEFAULT FALSE";   // Jet keeps a Yes/No value in the null mask: never Null, No when not given (no declared default: Model hides it)
             if (JetTypes.IsText(c.Decl)) s += " COLLATE NOCASE";
             return s;
         }

@@ -503,6 +503,18 @@ namespace JetSqlite
                         int from = FindWord(t, f, "FROM");
                         if (from > f + 1) t.RemoveRange(f + 1, from - f - 1);
                         t.Insert(f + 1, new Tok(TK.Ws, " "));
+                        // DELETE FROM t INNER JOIN u ON ... WHERE w: the rows of t that the join finds
+                        int tbl = Next(t, Next(t, f));
+                        if (tbl >= 0 && FindWord(t, tbl, "JOIN") >= 0)
+                        {
+                            var join = t.GetRange(tbl, t.Count - tbl);
+                            t.RemoveRange(tbl + 1, t.Count - tbl - 1);
+                            t.Add(new Tok(TK.Word, " WHERE rowid IN (SELECT "));
+                            t.Add(join[0]);
+                            t.Add(new Tok(TK.Word, ".rowid FROM "));
+                            t.AddRange(join);
+                            t.Add(new Tok(TK.RP, ")"));
+                        }
                         break;
                     }
                 case "INSERT":
