@@ -6,7 +6,7 @@ Imports VelnoMex
 
 ''' <summary>
 ''' The analysis server's collections: one CAnalyze per symbol key and the subscribers to its
-''' notifications; its queue of votes and the worker thread that runs them.
+''' notifications; its queue of votes and the locks over them.
 ''' </summary>
 Partial Public Class CAnalyzeServer
 
@@ -18,10 +18,6 @@ Partial Public Class CAnalyzeServer
         moBusyLock = New System.Threading.ReaderWriterLock
         moVoteInfo = New SortedList(Of String, TypeVoteInformation)
         moSignalEvent = New System.Threading.ManualResetEvent(False)
-        ' The worker that runs the queued votes and signal refreshes (WorkIt) until the program exits.
-        moThread = New System.Threading.Thread(AddressOf WorkIt)
-        moThread.IsBackground = True
-        moThread.Start()
     End Sub
 
 End Class

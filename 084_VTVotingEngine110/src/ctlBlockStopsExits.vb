@@ -665,6 +665,10 @@ Public Class ctlBlockStopsExits
         tdbStops.Splits(0).DisplayColumns("ClosePrices").Visible = False
         tdbStops.Splits(0).DisplayColumns("EntryCalcOption").Visible = False
         tdbParameters.Splits(0).DisplayColumns("Parameter").Locked = True
+        ' The captions the handlers name the parameter columns by (the grid layout, PropBag, is not read).
+        tdbParameters.Columns("MinValue").Caption = "Min Value"
+        tdbParameters.Columns("MaxValue").Caption = "Max Value"
+        tdbParameters.Columns("DefaultValue").Caption = "Default"
 
     End Sub
 

@@ -12,7 +12,7 @@ Public NotInheritable Class CHighestHigh
   Inherits CIndicatorBase
 
   Public Sub New()
-    InitializeDescription("Highest High", "HHV", "The highest high of the periods.")
+    InitializeDescription("Highest High Price", "HHV", "The highest high of the periods.")
     InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
     InitializeParameters(1, New String() {"Periods"}, _
                          New enuParamType() {enuParamType.enuParamTypePeriod}, _

@@ -8,7 +8,7 @@ Public NotInheritable Class CLowestLow
   Inherits CIndicatorBase
 
   Public Sub New()
-    InitializeDescription("Lowest Low", "LLV", "The lowest low of the periods.")
+    InitializeDescription("Lowest Low Price", "LLV", "The lowest low of the periods.")
     InitializeIndicator(enuIndicatorType.enuIndicatorTypePriceBased)
     InitializeParameters(1, New String() {"Periods"}, _
                          New enuParamType() {enuParamType.enuParamTypePeriod}, _

@@ -61,7 +61,7 @@ Public Class StopsTests
             oStop.Library = oLibrary
             colStops.Add(oStop.Name, sProgID)
         Next
-        Assert.Equal(17, colStops.Count)
+        Assert.Equal(18, colStops.Count)
 
         ' The names the voting engine and the order support look stops up by.
         Assert.Equal("VTStops110.CStops_NextPivotPoint", colStops("Next Pivot Point"))
@@ -70,6 +70,7 @@ Public Class StopsTests
         Assert.Equal("VTStops110.CStops_FixedLoss", colStops("Fixed Loss Stop"))
         Assert.Equal("VTStops110.CStops_Eights", colStops("Eights Stop"))
         Assert.Equal("VTStops110.CStops_TimeBoundary", colStops("Trade Session Boundary Stop"))
+        Assert.Equal("VTStops110.CStops_HighestHighPrice", colStops("Highest High Price"))
     End Sub
 
     <Fact>

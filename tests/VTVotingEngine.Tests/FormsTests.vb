@@ -162,8 +162,7 @@ Public Class FormsTests
     ''' Every strategy block the loader lists opens its settings dialog from the editor (its
     ''' EditSettingsEx on the strategy) and closes again without an error; a block the user is
     ''' not licensed for says so instead. The trade-plan blocks (Fulcrum, TradePlans, TradeScope)
-    ''' need the brokerage engine's trade plan manager and the Orders block the missing stop
-    ''' "Highest High Price" (see SelfTests).
+    ''' need the brokerage engine's trade plan manager.
     ''' </summary>
     <Fact>
     Public Sub EachBlocksDialogOpens()
@@ -185,7 +184,7 @@ Public Class FormsTests
         Dim asNotShown As New List(Of String)
         Dim nBlock As Integer
         For Each sProgID As String In modSDK.gcolAllStrategyBlocks.Values
-            If sProgID.EndsWith("CStrategyMain") OrElse sProgID.EndsWith("CStrategyManager") OrElse sProgID.EndsWith("CBlockFulcrum") OrElse sProgID.EndsWith("CBlockTradePlans") OrElse sProgID.EndsWith("CBlockTradeScope") OrElse sProgID.EndsWith("CBlockStops") Then Continue For
+            If sProgID.EndsWith("CStrategyMain") OrElse sProgID.EndsWith("CStrategyManager") OrElse sProgID.EndsWith("CBlockFulcrum") OrElse sProgID.EndsWith("CBlockTradePlans") OrElse sProgID.EndsWith("CBlockTradeScope") Then Continue For
             Dim oBlock As CStrategyBlockBase = CVotingEngineLib.CreateStrategyBlock(sProgID)
             nBlock += 1
             oBlock.UniqueID = "Block" & nBlock

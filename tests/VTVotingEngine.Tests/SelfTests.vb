@@ -10,8 +10,7 @@ Public Class SelfTests
     ''' which its full test runs for every block): created, loaded, saved, deleted twice and
     ''' serialized on a strategy made from the shipped template, leaving no table behind. Left
     ''' out: the trade-plan blocks (Fulcrum, TradePlans, TradeScope), which need the brokerage
-    ''' engine's trade plan manager, and the Orders block (CBlockStops), whose entry rules need the
-    ''' stop "Highest High Price" that no part holds yet.
+    ''' engine's trade plan manager.
     ''' </summary>
     <Fact>
     Public Sub EachStrategyBlockPassesItsSelfTest()
@@ -20,7 +19,7 @@ Public Class SelfTests
         File.Copy(Shipped("out", "Strategies", "Template", "Default.ots"), Path.Combine(msDir, "Strategies", "Template", "Default.ots"))
         Dim asFailed As New List(Of String)
         For Each sProgID As String In modSDK.gcolAllStrategyBlocks.Values
-            If sProgID.EndsWith("CStrategyMain") OrElse sProgID.EndsWith("CStrategyManager") OrElse sProgID.EndsWith("CBlockFulcrum") OrElse sProgID.EndsWith("CBlockTradePlans") OrElse sProgID.EndsWith("CBlockTradeScope") OrElse sProgID.EndsWith("CBlockStops") Then Continue For
+            If sProgID.EndsWith("CStrategyMain") OrElse sProgID.EndsWith("CStrategyManager") OrElse sProgID.EndsWith("CBlockFulcrum") OrElse sProgID.EndsWith("CBlockTradePlans") OrElse sProgID.EndsWith("CBlockTradeScope") Then Continue For
             Dim nTests As Integer = 0, nFailed As Integer = 0
             Dim sResults As String = String.Empty
             Try

@@ -170,4 +170,79 @@ Public Class StrategyTests
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' The strategy of StrategyOfBlocksRunsOnMadeData under the Orders block "Orders" with only
+    ''' its N-Bar stop on (3 bars): each of BOLC's signals on the made sine wave is voted, and the
+    ''' stop's exit (a signal of neither direction) follows it 3 bars later.
+    ''' </summary>
+    <Fact>
+    Public Sub OrdersBlockExitsTheVotedTradesByItsStop()
+        Call FormsTests.MadeProfile()
+        Dim sStrategy As String = Path.Combine(msDir, "Strategies", "Orders.ots")
+        Dim oIni As New CIni(sStrategy, "Voter")
+        oIni.SaveData("General", "VotingTolerance", 0)
+        oIni.Dispose()
+        Dim oTree As New CVotingTree(New CBlockStops, "Orders", 1)
+        oTree.maoTree(0) = New CVotingTree(New CBlockVoting, "Voter", 1)
+        oTree.maoTree(0).maoTree(0) = New CVotingTree(New CBlockSystemTesting, "Systems", 0)
+        For Each oBlock As CStrategyBlockBase In oTree.GetStrategies().Values
+            oBlock.LoadSettings(sStrategy, "", "", "")
+            oBlock.SaveSettings(sStrategy, False)
+        Next
+        oTree.Save(sStrategy, "_VotingTree")
+        Using oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=" & sStrategy)
+            oConn.Open()
+            oConn.ExecuteNonQuery("UPDATE [Systems_Systems] SET [Enabled] = ([Name] = 'BOLC'), [Force] = ([Name] = 'BOLC'), [Optimize] = False")
+            oConn.ExecuteNonQuery("UPDATE [Orders_Stops] SET [Enabled] = ([Stop] = 'N-Bar'), [Optimize] = False")
+            oConn.ExecuteNonQuery("UPDATE [Orders_Parameters] SET [DefaultValue] = 3 WHERE [Stop] = 'N-Bar'")
+        End Using
+
+        Dim aafBars(199)() As Single
+        For i As Integer = 0 To 199
+            Dim fClose As Single = CSng(100 + 10 * Math.Sin(i / 8.0))
+            aafBars(i) = New Single() {fClose - 0.5!, fClose + 1, fClose - 1, fClose}
+        Next
+        Dim oDP As New COrdersSymbol(aafBars)
+        Dim oStrategy As New CStrategyMain
+        oStrategy.UniqueID = "Orders"
+        oStrategy.LoadSettings(sStrategy, modUtilityMain.goProfile.ProfileDatabase, msDir & "\Results\Made.otr", "")
+        Dim tSettings As New TypeAnalyzeSettings
+        tSettings.nPass = enuNeuralNetworkPass.enuAnalyze
+        tSettings.dBTEndDate = oDP.Date(oDP.NumRec - 1)
+        tSettings.dStatsDate = oDP.Date(oDP.NumRec - 1)
+        tSettings.dMarketDate = oDP.Date(oDP.NumRec - 1)
+        Dim oSignals As CVotingSignalsBase = Nothing
+        Dim anLong(), anShort() As Short
+        Dim oSymbol As INSSymbol = MadeObject(Of INSSymbol).Make("Symbol", "MADE", "Country", "US", "Exchange", "NASDAQ", "SymbolType", enuSymbolType.enuSymbolTypeStock)
+        oStrategy.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, oSymbol, Nothing, oSignals, anLong, anShort)
+
+        Dim oBOLC As CSystemBase = CVotingEngineLib.CreateSystemObject(CStr(modSDK.gcolAllSystems("BOLC")))
+        Dim oExpected As New CSignals
+        oBOLC.CreateSignals(0, oDP.NumRec - 1, oDP, oExpected, New VTIndi110.CIndicatorLib)
+        Dim asExpected As New List(Of String)
+        For i As Integer = 0 To oExpected.NumberOfSignals - 1
+            asExpected.Add(CType(oExpected.ArrSignals(i) And &HF, enuSignals).ToString() & "@" & oExpected.ArrRecordNumbers(i))
+            asExpected.Add("enuSignalsNone@" & (oExpected.ArrRecordNumbers(i) + 3))
+        Next
+        Assert.NotNull(oSignals)
+        Assert.True(oExpected.NumberOfSignals > 0)
+        Assert.Equal(String.Join(" ", asExpected), Voted(oSignals))
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
+    ''' <summary>The made symbol as the Orders block reads it: one symbol, not a pair.</summary>
+    Private Class COrdersSymbol
+        Inherits CMadeSymbol
+        Public Sub New(ByVal aafOHLC()() As Single)
+            MyBase.New(aafOHLC)
+        End Sub
+        Public Overrides Property IsPairTrader() As Boolean
+            Get
+                Return False
+            End Get
+            Set(ByVal Value As Boolean)
+            End Set
+        End Property
+    End Class
+
 End Class
