@@ -293,7 +293,27 @@ Partial Public Class CRTData
     End With
   End Sub
 
+  ''' <summary>
+  ''' An end-of-day series: the period's bars as the symbol's data source keeps them (the
+  ''' program's end-of-day load) go into the record's data object, with the symbol's first and
+  ''' last dates and profit data; the clients are told as CreateDP_RT tells them.
+  ''' </summary>
   Private Sub CreateDP_EOD(ByVal nIndex As Integer, ByVal bNotify As Boolean)
+    Dim oSymbol As New CSymbol, bAdjustNumRec As Boolean, dStartDate As DateTime
+    With maryPCS(nIndex)
+      CType(oSymbol, INSSymbol).Initialize(msSymbol, msCountry, msExchange, mnSymbolType, "CRTData.CreateDP_EOD")
+      Dim oLoaded As IOTDP = goOTProcessCallback.LoadOTDataNET(oSymbol, DataNow(), mnSymbolType, .oPeriod, bAdjustNumRec, dStartDate)
+      If Not oLoaded Is Nothing Then SetWeeklyDPFromLoadOTData(CType(oLoaded, VTVotingEngine110.CDP), .oDP)
+      SetWeeklyDPFields(.oDP, .oDP.GetDPMgr, oSymbol, bAdjustNumRec, dStartDate)
+      .InitialDataLoaded = True
+      If bNotify Then
+        SyncLock mcolNotify
+          For Each objRTMgr As ZenveLor.IOTDataNotify In mcolNotify
+            If Not objRTMgr Is Nothing Then objRTMgr.NotifyChange(Me, enuDataChangedType.DataInitialised, .oPeriod.Periodicity, .oPeriod.Compression)
+          Next
+        End SyncLock
+      End If
+    End With
   End Sub
 
   Private Sub SetWeeklyDPFields(ByRef oDp As VTVotingEngine110.CDP, _

@@ -3,8 +3,9 @@
 -- CSymbol looks a symbol up in its type's table (see CSymbol.GetSymTable) by the key symbol,
 -- country, exchange and type; futures and currencies take their contract terms from Commodities.
 -- A symbol's analysis reads its own strategies (Strategies, a list split by \), its open position
--- (Pos) and its back-test dates (BTStart, BTEnd) from its row. It ships empty: a symbol that is not
--- listed keeps CSymbol's defaults.
+-- (Pos) and its back-test dates (BTStart, BTEnd) from its row. It lists only the example profile's
+-- made stock ACME (PROFILES\Default.vtp, Data\ACME.csv), whose analysis reads its row: a symbol that
+-- is not listed keeps CSymbol's defaults.
 BEGIN;
 
 CREATE TABLE [Stocks] ([Symbol] TEXT(20) COLLATE NOCASE NOT NULL, [Country] TEXT(10) COLLATE NOCASE NOT NULL, [Exchange] TEXT(50) COLLATE NOCASE NOT NULL, [SymbolType] SMALLINT NOT NULL,
@@ -56,5 +57,11 @@ CREATE TABLE [Commodities] ([Commodity] TEXT(20) COLLATE NOCASE NOT NULL, [Name]
     [PFactor] DOUBLE, [Margin] DOUBLE, [Typical] REAL, [TickSize] DOUBLE, [Pip] DOUBLE, [LotSize] DOUBLE, [Spread] DOUBLE, [Leverage] DOUBLE,
     [LastTrading] TEXT(50), [RolloverRule] TEXT(50), [Months] TEXT(50), [CCMonths] TEXT(50), [FirstNotice] TEXT(50),
     CONSTRAINT [CommodityKey] PRIMARY KEY ([Commodity]));
+
+-- Lists: the symbol lists the file holds (a list's display name and its table), which the symbol
+-- list window reads of every .vtd in Lists\<country>\; this file's tables are look-up tables, not lists.
+CREATE TABLE [Lists] ([DisplayName] TEXT(255), [TableName] TEXT(255));
+
+INSERT INTO [Stocks] ([Symbol], [Country], [Exchange], [SymbolType], [Name]) VALUES ('ACME', 'US', 'NASDAQ', 1, 'Acme Made Industries');
 
 COMMIT;

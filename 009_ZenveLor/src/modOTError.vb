@@ -944,7 +944,9 @@ HandleGenericSystemError:
         Log("GlobalThreadException: " & sMessage)
         ' The fixed numbers, -99998 here and -99999 in GlobalExceptionHandler, tell the two global
         ' handlers apart in the log.
-        LogError(e.Exception, -99998, e.Exception.Message, True)
+        ' The module's own handlers log as this assembly, through ErrorData directly: it refuses a
+        ' public wrapper called from within this module.
+        LogErrorInternal(ErrorData(Assembly.GetExecutingAssembly.FullName), e.Exception, -99998, e.Exception.Message, e.Exception.StackTrace, True, mbSilentReport)
         RestartApp()
 
     End Sub
@@ -959,7 +961,7 @@ HandleGenericSystemError:
 
         Log("GlobalExceptionHandler: " & sMessage)
         oNewException = New ApplicationException("Unhandled Exception: " & sMessage)
-        LogError(oNewException, -99999, sMessage, True)
+        LogErrorInternal(ErrorData(Assembly.GetExecutingAssembly.FullName), oNewException, -99999, sMessage, oNewException.StackTrace, True, mbSilentReport)
         ' When e.IsTerminating is True, the runtime ends the process after this handler returns,
         ' whatever the answer.
         RestartApp()

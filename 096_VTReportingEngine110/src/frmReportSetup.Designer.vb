@@ -149,6 +149,9 @@ Partial Class frmReportSetup
         Me.lblctlCmbPC.Text = "ctlCmbPC"
         Me.lblctlCmbPC.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Me.lblctlCmbPC.Visible = False
+        ' The periodicity list stands where its placeholder label stands.
+        Me.ctlCmbPC = New VelnoMex.ctlCmbPC With {.Name = "ctlCmbPC", .Location = Me.lblctlCmbPC.Location, .Size = Me.lblctlCmbPC.Size}
+        Me.grpPeriodicity.Controls.Add(Me.ctlCmbPC)
         '
         'lblProfileReports
         '

@@ -793,14 +793,14 @@ Public Class CSignalWatch
 
     Public Function ImportList(ByVal sProfile As String, ByVal sListName As String) As Boolean Implements IOTSignalWatch.ImportList
         ' The symbols of another profile (of one of its groups, or all) join this one.
-        Dim sPath As String = If(sProfile.Contains("\"), sProfile, IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "PROFILES", sProfile & ".vtp"))
+        Dim sPath As String = If(sProfile.Contains("\") OrElse sProfile.Contains("/"), sProfile, IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "PROFILES", sProfile & ".vtp"))
         If Not CType(moLaunch, IOTProcessCallback).ValidProfileToImport(sPath, False) Then Return False
         Dim oDB As DAO.Database = modUtility.goDBEngine().OpenDatabase(sPath)
         Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT * FROM [FocusList]")
         Dim bGroupAdded, bExists As Boolean
         Do While Not rs.EOF
             If Len(sListName) = 0 OrElse String.Compare(CStr(rs.Fields("NVIndustry").Value & ""), sListName, True) = 0 Then
-                goWorld.AddSymbol(CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("Country").Value & ""), CStr(rs.Fields("Exchange").Value & ""), CInt(rs.Fields("Type").Value), CStr(rs.Fields("Name").Value & ""), CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("NVIndustry").Value & ""), 0, CStr(rs.Fields("DataSource").Value & ""), CStr(rs.Fields("DataPath").Value & ""), bGroupAdded, bExists, False)
+                goWorld.AddSymbol(CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("Country").Value & ""), CStr(rs.Fields("ExchangeName").Value & ""), CInt(rs.Fields("Type").Value), CStr(rs.Fields("Name").Value & ""), CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("NVIndustry").Value & ""), 0, CStr(rs.Fields("DataSource").Value & ""), CStr(rs.Fields("DataPath").Value & ""), bGroupAdded, bExists, False)
             End If
             rs.MoveNext()
         Loop

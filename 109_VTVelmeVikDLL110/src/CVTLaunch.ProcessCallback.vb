@@ -69,7 +69,7 @@ Partial Public Class CVTLaunch
 
     ''' <summary>The data settings' service and the user signed in to it.</summary>
     Public Sub GetLoginInfo(ByRef sService As String, ByRef sUserName As String, ByRef sPassword As String, ByRef sLibrary As String, ByRef sProgID As String, ByRef sDatafeedName As String, ByRef sHostName As String, ByRef nTimeout As Short) Implements IOTProcessCallback.GetLoginInfo
-        sService = goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService", "none")
+        sService = goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService", "None")
         sUserName = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Username", "")
         sPassword = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Password", "")
         sDatafeedName = sService
@@ -189,10 +189,7 @@ Partial Public Class CVTLaunch
     ''' <summary>A symbol list file (.vtp map, profile) whose symbols the focus list takes.</summary>
     Public Function ImportSymbols(ByVal sPath As String, ByVal nImportList As enuScanList, ByVal sListID As String) As Boolean Implements IOTProcessCallback.ImportSymbols
         If Not ValidProfileToImport(sPath, True) Then Return False
-        Dim oImport As New CyraLia.CSymbolImport
-        oImport.ImportSymbolListByPath(sPath, Not sPath.EndsWith(".vtp", StringComparison.OrdinalIgnoreCase))
-        goWorld.UpdateWorld(True)
-        Return True
+        Return moSignalWatch.ImportList(sPath, sListID)
     End Function
 
     Public Function ValidProfileToImport(ByVal sPath As String, ByVal bAlertUI As Boolean) As Boolean Implements IOTProcessCallback.ValidProfileToImport

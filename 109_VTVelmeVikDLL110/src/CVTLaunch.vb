@@ -157,7 +157,7 @@ Partial Public Class CVTLaunch
         moSignalWatch = New CSignalWatch(Me)
         OpenProfile(LastProfilePath())
 
-        ' The process layer and its data server.
+        ' The process layer, its data server and its analysis server.
         moProcessLib = New CProcessLib
         moProcessLib.InitError(AppPath, LOG_FILE)
         moProcessLib.Init()
@@ -166,6 +166,12 @@ Partial Public Class CVTLaunch
         VTLanguage110._modIndicators._Initialize(oIndicatorLib)
         Call New QuariVex.CNSDataLib().Initialize(AppPath.TrimEnd("\"c), OmniDataPath(), moDPMgr, oIndicatorLib, moSignalWatch)
         modMain.goDataServer = New CDataServer
+        ' The other libraries (the profile's timeframes) reach it as ZenveLor's goIDataServer.
+        ZenveLor.modMain.goIDataServer = modMain.goDataServer
+        modMain.goDataServer.UIObject = New CyraLia.frmServerSettings
+        modMain.goAnalyzeServer = New CAnalyzeServer
+        modMain.goTransform = New CTransform
+        modMain.goTransform.LoadUserPreferences(moSecurity.AuthorizedRT)
         LoadTimeframes()
         StartOmniData()
 
@@ -213,6 +219,8 @@ Partial Public Class CVTLaunch
         ' The profile's pattern settings (its Ini and CustomPatterns tables).
         moPatternManager.LoadSettings(goProfile.ProfileDatabase)
         goWorld = New CWorld(goProfile, Me)
+        modMain.goUserInterface = CType(goWorld, IVTUserInterface)
+        modMain.goUserInterface.LoadUserPreferences()
         ' The profile's results database (Results\name.otr), which the strategies keep their results in.
         goGlobals.Utility.InitializeResults(goProfile.Name)
         goVote = New VTVotingEngine110.CStrategyManager
@@ -227,6 +235,8 @@ Partial Public Class CVTLaunch
     ''' <summary>The data server loads the profile's timeframes (the daily one at least).</summary>
     Friend Sub LoadTimeframes()
         Dim oDataServer As CDataServer = modMain.goDataServer
+        ' Only a real-time profile waits for a live feed; the others load their stored bars.
+        oDataServer.EOD = Not goProfile.IsRTProfile
         oDataServer.ResetPCsToLoad()
         oDataServer.AddPCToLoad(New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False)
         For nIndex As Integer = 0 To goVote.NumPeriods - 1
@@ -266,6 +276,7 @@ Partial Public Class CVTLaunch
         Dim oBrokerManager As IBrokerManager = oBrokers
         goBrokerManager = oBrokerManager
         oBrokerManager.Initialize(moSignalWatch, moDPMgr, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, 0)
+        oBrokerManager.CreateEliteTraderDeferred()
         goAlertManager = oBrokerManager.AlertManager
     End Sub
 

@@ -222,10 +222,26 @@ Partial Public Class CVTMain
         Process.Start(sUrl)
     End Sub
 
-    ''' <summary>The symbols of a list file (a map, a profile or a text file) join the focus list.</summary>
+    ''' <summary>
+    ''' The symbols of the file the main window chose join the focus list: a map or profile's through
+    ''' the callback, a text, Excel or database file's from the table and column chosen (as
+    ''' CSymbolImport imports the file its own dialog chooses).
+    ''' </summary>
     Private Sub ImportSymbolFile(ByVal sFile As String)
         Dim oImport As New CyraLia.CSymbolImport
-        oImport.ImportSymbolListByPath(sFile, Not sFile.EndsWith(".vtp", StringComparison.OrdinalIgnoreCase))
+        Dim oCallback As IOTProcessCallback = CType(moLaunch, IOTProcessCallback)
+        If oImport.IsDalrizaFileExt(sFile) AndAlso oCallback.ValidProfileToImport(sFile, False) Then
+            oCallback.ImportSymbols(sFile, enuScanList.enuScanListFocusList, "")
+        Else
+            Dim nType As enuImportType = oImport.FileExtentionIndex(sFile), sTable As String = "", sField As String = ""
+            If nType < 0 OrElse Not oImport.OpenFile(sFile, nType) Then Exit Sub
+            If New CyraLia.frmSelectSymbolLoc().Display(oImport, nType, sTable, sField) Then
+                For Each tSymbol As tSymbol In oImport.GetSymbols(sFile, sTable, sField, nType, New SortedList(Of String, String)).Values
+                    oCallback.frmFocusListSymbolExists(tSymbol.sSymbol, True, "")
+                Next
+            End If
+            oImport.CloseFile()
+        End If
         RefreshFocusList()
     End Sub
 
@@ -487,7 +503,8 @@ Partial Public Class CVTMain
     Public Sub mnuPopupPlaybackLabmodeClick() Implements IVTMDIMain.mnuPopupPlaybackLabmodeClick
         ' The lab mode: the market replayed from a date (the simulation's dates chosen first).
         Dim oForm As New CyraLia.frmLabModeBegin
-        oForm.Initialize(False, "", goGlobals.LabModeStartDate, Today, goWorld.IsRTProfile)
+        ' The simulation starts where the last one started (a year back the first time: an unset date is out of the pickers' range).
+        oForm.Initialize(False, "", If(goGlobals.LabModeStartDate = Date.MinValue, Today.AddYears(-1), goGlobals.LabModeStartDate), Today, goWorld.IsRTProfile)
         If ShowDialogForm(oForm) <> DialogResult.OK Then Exit Sub
         goGlobals.Mode = If(goGlobals.Mode = enuMode.LAB_MODE, enuMode.REAL_MODE, enuMode.LAB_MODE)
         CType(moUI, IVTMDIMainUIPopup).mnuPopupPlaybackLabmodeChecked = goGlobals.Mode = enuMode.LAB_MODE

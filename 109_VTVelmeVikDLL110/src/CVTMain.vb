@@ -551,7 +551,8 @@ Partial Public Class CVTMain
 
     ''' <summary>
     ''' A queued symbol: its data downloaded (forced or when missing) and reloaded; charted
-    ''' symbols only when asked so; the charts showing it take the new bars.
+    ''' symbols only when asked so; its analysis run (the strategies, with the back-test when forced);
+    ''' the charts showing it take the new bars.
     ''' </summary>
     Private Sub ProcessSymbolCommand(ByVal oCommand As CSymbolCommand)
         Dim sNative As String = String.Empty
@@ -565,6 +566,13 @@ Partial Public Class CVTMain
                     If Not oData Is Nothing Then
                         oData.ReloadData(False, False)
                         modMain.goDataServer.FreeReference(oData, Nothing)
+                    End If
+                End If
+                If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then
+                    Dim oAnalysis As CAnalyze = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+                    If Not oAnalysis Is Nothing Then
+                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, enuNeuralNetworkPass.enuAnalyze, False)
+                        modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
                     End If
                 End If
                 For Each oWindow As CChartWindow In oCharts

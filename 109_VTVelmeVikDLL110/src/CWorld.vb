@@ -14,6 +14,11 @@ Public Class CWorld
     Implements IWorld
 
     Private Const TABLE_FOCUSLIST As String = "FocusList"
+    ''' <summary>The signal statistics the analysis writes per symbol (103 CProfile.GetUpdateStatsSQL takes those the table has).</summary>
+    Private Const STATS_COLUMNS As String = "[Sig] LONG, [ADV] LONG, [Bars] LONG, [SigType] LONG, [AdvisorCutoff] LONG, [Strategy] TEXT(255), [SigRunDate] DATETIME, " &
+        "[BTHR] LONG, [BTAPR] LONG, [BTProfPct] LONG, [BTNL] LONG, [BTNS] LONG, [BTNT] LONG, [BTPL] LONG, [BTPS] LONG, [BTPT] LONG, [BTZS] LONG, [BTTDays] LONG, " &
+        "[FTHR] LONG, [FTAPR] LONG, [FTProfPct] LONG, [FTNL] LONG, [FTNS] LONG, [FTNT] LONG, [FTPL] LONG, [FTPS] LONG, [FTPT] LONG, [FTZS] LONG, [FTTDays] LONG, " &
+        "[ATR] SINGLE, [BPY] LONG, [GSig] LONG, [GSigCount] SINGLE, [Fulcrum] LONG, [PAT] TEXT(50), [PName] TEXT(255), [STR] SHORT, [PD] SHORT, [DSSRank] LONG"
     Private ReadOnly moProfile As CProfile
     Private ReadOnly moLaunch As CVTLaunch
     Private msSelectedGroup As String = String.Empty
@@ -37,8 +42,8 @@ Public Class CWorld
         For Each oTable As DAO.TableDef In oDB.TableDefs
             If String.Compare(oTable.Name, TABLE_FOCUSLIST, True) = 0 Then Exit Sub
         Next
-        oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(50), [Country] TEXT(10), [Exchange] TEXT(50), [Type] SHORT, [Name] TEXT(255), [BaseSymbol] TEXT(50), " &
-                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [WatchList] BIT, [DataSource] TEXT(50), [DataPath] TEXT(255))")
+        oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(50), [Country] TEXT(10), [Exchange] TEXT(50), [ExchangeName] TEXT(50), [Type] SHORT, [Name] TEXT(255), [BaseSymbol] TEXT(50), " &
+                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [WatchList] BIT, [DataSource] TEXT(50), [DataPath] TEXT(255), " & STATS_COLUMNS & ")")
     End Sub
 
     ''' <summary>The focus list's rows as symbols (sGroup from NVIndustry).</summary>
@@ -51,7 +56,7 @@ Public Class CWorld
             tSymbol.sSymbol = CStr(rs.Fields("Symbol").Value)
             tSymbol.sDisplaySymbol = goGlobals.DisplaySymbol(tSymbol.sSymbol)
             tSymbol.sCountry = NullText(rs.Fields("Country").Value)
-            tSymbol.sExchange = NullText(rs.Fields("Exchange").Value)
+            tSymbol.sExchange = NullText(rs.Fields("ExchangeName").Value)
             tSymbol.nSymbolType = CType(If(IsDBNull(rs.Fields("Type").Value), 0, rs.Fields("Type").Value), enuSymbolType)
             tSymbol.sName = NullText(rs.Fields("Name").Value)
             tSymbol.sGroup = NullText(rs.Fields("NVIndustry").Value)
@@ -90,16 +95,16 @@ Public Class CWorld
 
     ''' <summary>
     ''' The symbols' last signals of a strategy in a timeframe, from the strategy's focus list table
-    ''' (FocusList_strategy_periodicity_compression, its Signal column); none before the analysis made it.
+    ''' (FocusList_strategy_periodicity_compression, its Sig column: the masked signal); none before the analysis made it.
     ''' </summary>
     Friend Function StrategySignals(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Dictionary(Of String, Integer)
         Dim colSignals As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         Dim sTable As String = "FocusList_" & sStrategy & "_" & CInt(nPeriodicity) & "_" & nCompression
         For Each oTable As DAO.TableDef In goGlobals.gdbProfile.TableDefs
             If String.Compare(oTable.Name, sTable, True) <> 0 Then Continue For
-            Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol], [Signal] FROM [" & oTable.Name & "]")
+            Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol], [Sig] FROM [" & oTable.Name & "]")
             Do While Not rs.EOF
-                colSignals(CStr(rs.Fields("Symbol").Value)) = CInt(If(IsDBNull(rs.Fields("Signal").Value), 0, rs.Fields("Signal").Value))
+                colSignals(CStr(rs.Fields("Symbol").Value)) = CInt(If(IsDBNull(rs.Fields("Sig").Value), 0, rs.Fields("Sig").Value))
                 rs.MoveNext()
             Loop
             rs.Close()
@@ -167,18 +172,18 @@ Public Class CWorld
 
     ''' <summary>A symbol joins the focus list (its group too, when new); False when it was there already.</summary>
     Public Function AddSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As Integer, ByVal sName As String, ByVal sBaseSymbol As String, ByVal sGroup As String, ByVal nTradeSession As Integer, ByVal sDataSource As String, ByVal sDataPath As String, ByRef bGroupAdded As Boolean, ByRef bSymbolAlreadyExists As Boolean, ByVal bUpdateWorld As Boolean) As Boolean Implements IWorld.AddSymbol
-        bSymbolAlreadyExists = ReadSymbols(" WHERE [Symbol] = [par1] AND [Country] = [par2] AND [Exchange] = [par3]", sSymbol, sCountry, sExchange).Count > 0
+        bSymbolAlreadyExists = ReadSymbols(" WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3]", sSymbol, sCountry, sExchange).Count > 0
         If bSymbolAlreadyExists Then Return False
         bGroupAdded = Len(sGroup) > 0 AndAlso Not GroupExists(sGroup)
-        Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath], [BaseSymbol], [WatchList]) " &
-              "VALUES ([par1], [par2], [par3], [par4], [par5], [par6], [par7], [par8], [par9], [par10], 0)",
+        Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath], [BaseSymbol], [WatchList]) " &
+              "VALUES ([par1], [par2], [par3], [par3], [par4], [par5], [par6], [par7], [par8], [par9], [par10], 0)",
               {sSymbol, sCountry, sExchange, nType, sName, sGroup, nTradeSession, sDataSource, sDataPath, sBaseSymbol}).Execute()
         If bUpdateWorld Then UpdateWorld(True)
         Return True
     End Function
 
     Public Sub RemoveSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As Integer, ByVal sGroup As String, ByVal bUpdateWorld As Boolean) Implements IWorld.RemoveSymbol
-        Query("DELETE FROM [FocusList] WHERE [Symbol] = [par1] AND [Country] = [par2] AND [Exchange] = [par3]", {sSymbol, sCountry, sExchange}).Execute()
+        Query("DELETE FROM [FocusList] WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3]", {sSymbol, sCountry, sExchange}).Execute()
         If bUpdateWorld Then UpdateWorld(True)
     End Sub
 
@@ -388,7 +393,7 @@ Public Class CWorld
         End Set
     End Property
 
-    Public Property LongSignalColor() As Integer Implements IWorld.LongSignalColor
+    Public Property LongSignalColor() As Integer Implements IWorld.LongSignalColor, IVTUserInterface.LongSignalColor
         Get
             Return Profile.LongSignalColor
         End Get
@@ -397,7 +402,7 @@ Public Class CWorld
         End Set
     End Property
 
-    Public Property ShortSignalColor() As Integer Implements IWorld.ShortSignalColor
+    Public Property ShortSignalColor() As Integer Implements IWorld.ShortSignalColor, IVTUserInterface.ShortSignalColor
         Get
             Return Profile.ShortSignalColor
         End Get

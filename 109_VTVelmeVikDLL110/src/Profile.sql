@@ -1,15 +1,20 @@
 -- Database\Profile_Install.vtp, the empty profile a new profile starts from (PROFILES\name.vtp);
 -- a Jet database, kept as the Jet stand-in's SQLite file. Ini holds the profile's settings (CIni's
--- table), FocusList its symbols (a row a symbol: its group in NVIndustry and the data source its
--- bars come from), PeriodSettings its timeframes (empty: the daily one is made when it opens).
+-- table), FocusList its symbols (a row a symbol: its group in NVIndustry, the data source its
+-- bars come from, its exchange as the symbol lists sort it (Exchange) and as the analysis finds it
+-- (ExchangeName), and the signal statistics the analysis writes), PeriodSettings its timeframes (empty: the daily one is made when it opens).
 BEGIN;
 
 CREATE TABLE [Ini] ([Section] TEXT(255) NOT NULL COLLATE NOCASE, [Item] TEXT(255) NOT NULL COLLATE NOCASE, [Type] INT NOT NULL, [Description] TEXT(255) COLLATE NOCASE,
     [DataBoolean] BIT, [DataDate] DATETIME, [DataLong] INT, [DataString] LONGTEXT COLLATE NOCASE, [DataSingle] REAL, [DataDouble] DOUBLE,
     [DataCurrency] CURRENCY, [DataBlob] LONGBLOB, CONSTRAINT [PrimaryKey] PRIMARY KEY ([Section], [Item]));
 
-CREATE TABLE [FocusList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(10) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [Type] SMALLINT, [Name] TEXT(255) COLLATE NOCASE,
-    [BaseSymbol] TEXT(50) COLLATE NOCASE, [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [WatchList] BIT NOT NULL DEFAULT 0, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE);
+CREATE TABLE [FocusList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(10) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [ExchangeName] TEXT(50) COLLATE NOCASE, [Type] SMALLINT, [Name] TEXT(255) COLLATE NOCASE,
+    [BaseSymbol] TEXT(50) COLLATE NOCASE, [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [WatchList] BIT NOT NULL DEFAULT 0, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE,
+    [Sig] INT, [ADV] INT, [Bars] INT, [SigType] INT, [AdvisorCutoff] INT, [Strategy] TEXT(255), [SigRunDate] DATETIME,
+    [BTHR] INT, [BTAPR] INT, [BTProfPct] INT, [BTNL] INT, [BTNS] INT, [BTNT] INT, [BTPL] INT, [BTPS] INT, [BTPT] INT, [BTZS] INT, [BTTDays] INT,
+    [FTHR] INT, [FTAPR] INT, [FTProfPct] INT, [FTNL] INT, [FTNS] INT, [FTNT] INT, [FTPL] INT, [FTPS] INT, [FTPT] INT, [FTZS] INT, [FTTDays] INT,
+    [ATR] REAL, [BPY] INT, [GSig] INT, [GSigCount] REAL, [Fulcrum] INT, [PAT] TEXT(50), [PName] TEXT(255), [STR] SMALLINT, [PD] SMALLINT, [DSSRank] INT);
 
 CREATE TABLE [PeriodSettings] ([Periodicity] SMALLINT, [Compression] SMALLINT, [BasePeriodicity] SMALLINT, [BaseCompression] SMALLINT,
     [AdvisorThresholdPct] REAL, [votingTolerance] REAL, [enableGoodSys] SMALLINT, [maxGoodSys] SMALLINT, [MinSigForGoodSys] SMALLINT,

@@ -10,9 +10,8 @@ Public Class SymbolListTests
     <Fact>
     Public Sub SymbolListOpensWithTheDataSourcesAndLists()
         NewFolder()
-        ' The symbols database's list of lists, which the scans' list manager (092) makes in it.
-        goGlobals.gdbSymbols.Execute("CREATE TABLE Lists (ListID LONG, DisplayName TEXT(64), TableName TEXT(64), TotalCount LONG)")
-        goGlobals.gdbSymbols.Execute("INSERT INTO Lists (ListID, DisplayName, TableName, TotalCount) VALUES (1, 'Technology', 'FocusListTechnology', 0)")
+        ' A list in the symbols database's list of lists (shipped empty).
+        goGlobals.gdbSymbols.Execute("INSERT INTO Lists (DisplayName, TableName) VALUES ('Technology', 'FocusListTechnology')")
         goGlobals.gdbSymbols.Execute("CREATE TABLE FocusListTechnology (Symbol TEXT(20), Country TEXT(10), Exchange TEXT(50), SymbolType SHORT, Name TEXT(100), NVIndustry TEXT(100))")
         goGlobals.gdbSymbols.Execute("INSERT INTO FocusListTechnology VALUES ('IBM', 'US', 'NYSE', 1, 'International Business Machines', 'Computers')")
         goGlobals.gdbSymbols.Execute("INSERT INTO FocusListTechnology VALUES ('MSFT', 'US', 'NASDAQ', 1, 'Microsoft', 'Software')")

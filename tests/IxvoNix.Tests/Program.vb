@@ -56,6 +56,9 @@ Friend Module Program
         File.Delete(Path.Combine(msDir, "VelmeVik.Log"))
     End Sub
 
+    ''' <summary>The profile's symbols and the titles of the chart windows right after the start.</summary>
+    Friend masStartSymbols() As String, masStartCharts() As String
+
     ''' <summary>The running program's main window (started on first use).</summary>
     Friend Function Main() As IxvoNix.mdiMain
         If moMain Is Nothing Then
@@ -65,6 +68,11 @@ Friend Module Program
             moMain = New IxvoNix.mdiMain
             moMain.Show()
             WaitFor(Function() moMain.Visible AndAlso Not goWorld Is Nothing)
+            ' What the start showed, before other tests change the profile or close its charts.
+            Dim atSymbols() As tSymbol = Nothing
+            Dim nSymbols As Integer = goWorld.GetAllSymbols(atSymbols)
+            masStartSymbols = If(atSymbols, New tSymbol() {}).Take(nSymbols).Select(Function(t) t.sSymbol).ToArray()
+            masStartCharts = OpenForms(Of IxvoNix.frmDirectX)().Where(Function(f) Not TypeOf f Is IxvoNix.mdiMain AndAlso f.Visible).Select(Function(f) f.Text).ToArray()
         End If
         Return moMain
     End Function

@@ -17,19 +17,14 @@ Public Class StartTests
         Assert.NotNull(VTProcess110.modMain.goDataServer)
         ' The example profile (PROFILES\Default.vtp) is open, with its made symbol.
         Assert.Equal("Default", modUtilityMain.goProfile.Name)
-        Dim atSymbols() As tSymbol = Nothing
-        Assert.Equal(1, modUtilityMain.goWorld.GetAllSymbols(atSymbols))
-        Assert.Equal("ACME", atSymbols(0).sSymbol)
+        Assert.Equal(New String() {"ACME"}, masStartSymbols)
     End Sub
 
     <Fact>
     Public Sub TheProfilesSymbolIsChartedInAWindowOfItsOwn()
         Program.Main()
 
-        Dim oChart As IxvoNix.frmDirectX = OpenForms(Of IxvoNix.frmDirectX)().FirstOrDefault(Function(f) Not TypeOf f Is IxvoNix.mdiMain)
-        Assert.True(oChart IsNot Nothing, LoggedErrors())
-        Assert.StartsWith("ACME - Acme Made Industries", oChart.Text)
-        Assert.True(oChart.Visible)
+        Assert.True(masStartCharts.Any(Function(s) s.StartsWith("ACME - Acme Made Industries")), LoggedErrors())
     End Sub
 
 End Class

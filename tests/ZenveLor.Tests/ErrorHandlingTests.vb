@@ -2,6 +2,7 @@ Imports System.IO
 Imports Xunit
 Imports ZenveLor
 
+<Collection("modOTError")>
 Public Class ErrorHandlingTests
 
     ''' <summary>
