@@ -110,6 +110,17 @@ Public Class CFulcrumManager
         Return fPrice >= fFulcrumLowerCushionLevel AndAlso fPrice <= fFulcrumUpperCushionLevel
     End Function
 
+    ''' <summary>The program's one fulcrum list, showing the fulcrums of the manager that opened it last.</summary>
+    Private Shared mfrmFulcrumList As frmFulcrumList
+
+    ''' <summary>Shows the fulcrum list of this broker's fulcrums (the open one is filled again and brought forward).</summary>
+    Public Sub ShowFulcrumList() Implements IFulcrumManager.ShowFulcrumList
+        If mfrmFulcrumList Is Nothing OrElse mfrmFulcrumList.IsDisposed Then mfrmFulcrumList = New frmFulcrumList
+        mfrmFulcrumList.Initialize(Me)
+        mfrmFulcrumList.Show()
+        mfrmFulcrumList.Activate()
+    End Sub
+
     ' The chart editor and the fulcrum analysis are not part of this engine: the members below
     ' answer that nothing was done.
     Public Sub AddFulcrum(ByVal oGraph As IOTGraph, ByVal oSymbol As INSSymbol, ByVal oDP As CNSDPBase, ByVal dCreationDate As Date, ByVal sProfile As String) Implements IFulcrumManager.AddFulcrum
@@ -132,8 +143,6 @@ Public Class CFulcrumManager
         Return False
     End Function
     Public Sub EstablishFulcrumLevels(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal fPositionLong As Single, ByVal fPositionShort As Single, ByRef oFulcrum As IFulcrum) Implements IFulcrumManager.EstablishFulcrumLevels
-    End Sub
-    Public Sub ShowFulcrumList() Implements IFulcrumManager.ShowFulcrumList
     End Sub
     Public Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IFulcrumManager.CloseEditSession
     End Sub

@@ -13,7 +13,8 @@ Partial Public Class CTradePlanManager
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
 
-    Private ReadOnly mcolTemplates As New SortedList(Of String, ITradePlanTemplate)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The templates of the program's one templates folder, shared by every broker's manager.</summary>
+    Private Shared ReadOnly mcolTemplates As New SortedList(Of String, ITradePlanTemplate)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly mcolThrottleTrades As New SortedList(Of String, TypeThrottleTrade)
     ''' <summary>The basket of each position that came in one, by CTradePlanUtils.CreateKey.</summary>
     Private ReadOnly mcolBaskets As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
@@ -97,6 +98,28 @@ Partial Public Class CTradePlanManager
         Return True
     End Function
 
+    ''' <summary>A new template of one step that enters the plan's whole quantity at market (the short side mirrors the long).</summary>
+    Friend Function NewTemplate(ByVal sTemplateName As String, ByRef sError As String) As Boolean
+        Dim oTemplate As ITradePlanTemplate = EmptyTemplate()
+        Dim oCondition As New CTradeCondition With {.ConditionType = ITradeCondition.enuConditionType.enuOrder}
+        Dim oStep As New CTradeStep
+        If mcolTemplates.ContainsKey(sTemplateName.Trim) Then
+            sError = TL("The template '%1' already exists.", sTemplateName.Trim)
+            Return False
+        End If
+        oTemplate.TemplateName = sTemplateName.Trim
+        oCondition.Orders.Add(New CTradePlanOrder With {.OrderAction = IOrder.enuOrderAction.enuBuy, .OrderType = IOrder.enuOrderType.enuMarket, .QuantityPercent = 100})
+        oStep.Conditions.Add(oCondition)
+        oTemplate.LongPlan.AddTradeStep(oStep)
+        Return SaveTemplate(oTemplate, sError)
+    End Function
+
+    ''' <summary>Removes the template's file and takes it out of the cache.</summary>
+    Friend Sub DeleteTemplate(ByVal sTemplateName As String)
+        If File.Exists(TemplateFile(sTemplateName)) Then File.Delete(TemplateFile(sTemplateName))
+        UpdateTemplateInCache(sTemplateName, Nothing)
+    End Sub
+
     Public Sub UpdateTemplateInCache(ByVal sTemplateName As String, ByVal oTemplate As ITradePlanTemplate) Implements ITradePlanManager.UpdateTemplateInCache
         If oTemplate Is Nothing Then
             mcolTemplates.Remove(sTemplateName)
@@ -142,6 +165,13 @@ Partial Public Class CTradePlanManager
             Return ""
         End Get
     End Property
+
+    ''' <summary>Sets the template DefaultTemplate answers with, in the brokerage settings.</summary>
+    Friend Sub SetDefaultTemplate(ByVal sTemplateName As String)
+        Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+        oIni.SaveData(INI_SECTION, INI_ITEM_DEFAULT_TEMPLATE, sTemplateName)
+        oIni.Dispose()
+    End Sub
 
     ''' <summary>No template is kept per symbol or signal: the callers fall back to the default.</summary>
     Public Function LoadSignalTemplate(ByVal sProfile As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As ITradePlanTemplate Implements ITradePlanManager.LoadSignalTemplate
@@ -528,9 +558,9 @@ Partial Public Class CTradePlanManager
 #End Region
 
 #Region "Windows and charts"
-    ' The trade plan and template editors, the option chain and finder, the quick trade window and
-    ' the drawing of plans on charts are windows of other parts; no part of this program builds
-    ' them, so these members do nothing and answer that nothing was done.
+    ' The trade plan and template editors, the option chain and finder and the drawing of plans on
+    ' charts are windows of other parts; no part of this program builds them, so these members do
+    ' nothing and answer that nothing was done.
     Public Function CreateTradePlan(ByVal oDP As CNSDPBase, ByVal nEntryRec As Integer, ByVal dEntryPrice As Double, ByVal nOrderAction As IOrder.enuOrderAction, ByVal sProfile As String, ByVal bDragging As Boolean, ByVal bAllowAutoTrade As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlan
         Return CreateTradePlanAuto(oDP, nEntryRec, dEntryPrice, sProfile, DefaultTemplate, "", nOrderAction, 0, False, sError)
     End Function
@@ -558,9 +588,17 @@ Partial Public Class CTradePlanManager
     Public Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal sStrategyName As String, ByVal bFulcrum As Boolean, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
         Return False
     End Function
+    ''' <summary>The templates' window: the templates listed, a new one made, one deleted or made the default.</summary>
     Public Function ManageTemplates(ByVal bModal As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.ManageTemplates
-        sError = TL("The trade plan editor is not available.")
-        Return False
+        Dim oWindow As New frmTradePlanTemplates
+        oWindow.Initialize(Me)
+        If bModal Then
+            oWindow.ShowDialog()
+            oWindow.Dispose()
+        Else
+            oWindow.Show()
+        End If
+        Return True
     End Function
     Public Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements ITradePlanManager.CloseEditSession
     End Sub
@@ -625,9 +663,19 @@ Partial Public Class CTradePlanManager
     End Sub
     Public Sub StartLabSession() Implements ITradePlanManager.StartLabSession
     End Sub
+    ''' <summary>The program's one quick trade window, shared by every manager as the throttle is.</summary>
+    Private Shared mfrmQuickTrade As frmQuickTrade
+
+    ''' <summary>Shows the quick trade window on the data's symbol (the open one is brought forward).</summary>
     Public Sub ShowQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.ShowQuickTrade
+        If mfrmQuickTrade Is Nothing OrElse mfrmQuickTrade.IsDisposed Then mfrmQuickTrade = New frmQuickTrade
+        mfrmQuickTrade.Initialize(oDP)
+        mfrmQuickTrade.Show()
+        mfrmQuickTrade.Activate()
     End Sub
+    ''' <summary>A click on another chart moves the open quick trade window to that chart's symbol.</summary>
     Public Sub UpdateQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.UpdateQuickTrade
+        If mfrmQuickTrade IsNot Nothing AndAlso Not mfrmQuickTrade.IsDisposed AndAlso oDP IsNot Nothing Then mfrmQuickTrade.Initialize(oDP)
     End Sub
     Public Sub DisplayBasketUI(ByVal sGroup As String, ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByRef asName() As String) Implements ITradePlanManager.DisplayBasketUI
     End Sub
