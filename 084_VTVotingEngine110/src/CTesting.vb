@@ -840,8 +840,8 @@ Public Class CTesting
          Dim oImporter As New CProfileImport
 
          lNumTests += 1
-         ' Fixed absolute paths, so the import runs only where those files exist.
-         oImporter.ImportProfile("U:\VB60\Profiles\Default.otp", "Default", "U:\VB60\Models\")
+         ' The old profile and its models in the program folder.
+         oImporter.ImportProfile(AppPath() & "\Profiles\Default.otp", "Default", AppPath() & "\Models\")
 
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sError)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)

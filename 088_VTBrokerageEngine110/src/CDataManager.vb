@@ -512,8 +512,7 @@ Public Class CDataManager
         ' In these modes the last bar is the final record. For example, NumRec = 250 gives nEndRec
         ' = 249. The close comes from the final record of oDPBase, which can hold a different
         ' number of records.
-        If (goGlobals.Mode = enuMode.LAB_MODE Or goGlobals.Mode = enuMode.LAB_MODE Or _
-            goGlobals.Mode = enuMode.LAB_MODE Or goGlobals.Mode = enuMode.LAB_MODE) Then
+        If (goGlobals.Mode = enuMode.REAL_MODE) Then
             nEndRec = oDP.NumRec - 1
             dEndDate = oDP.Date(nEndRec)
 

@@ -272,6 +272,7 @@ Public Class frmReportSetup
             ' The symbol list is filled from the first strategy, the one just selected in
             ' cmbStrategy.
             SetupSymbolsList(masStrategyNames(0))
+            mbInitialized = True
 
             goMouse.Done()
 

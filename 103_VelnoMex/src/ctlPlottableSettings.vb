@@ -103,8 +103,12 @@ Public Class ctlPlottableSettings
 
     Private Function ParameterText(ByVal nIndex As Integer) As String
         Select Case moPlottable.ParameterType(nIndex)
-            Case enuParamType.enuParamTypeString, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePlot
+            Case enuParamType.enuParamTypeString, enuParamType.enuParamTypePlot
                 Return moPlottable.ParameterValueString(nIndex)
+            Case enuParamType.enuParamTypeEnum
+                ' An enum without names (none set for it) shows its number.
+                If moPlottable.ParameterDisplayEnum(nIndex, Nothing, Nothing) > 0 Then Return moPlottable.ParameterValueEnum(nIndex)
+                Return moPlottable.ParameterValue(nIndex).ToString
             Case Else
                 Return moPlottable.ParameterValue(nIndex).ToString
         End Select
@@ -114,8 +118,14 @@ Public Class ctlPlottableSettings
         If mbLoading OrElse moPlottable Is Nothing OrElse e.RowIndex < 0 Then Exit Sub
         Dim sValue As String = CStr(mgrdParameters.Rows(e.RowIndex).Cells(1).Value)
         Select Case moPlottable.ParameterType(e.RowIndex)
-            Case enuParamType.enuParamTypeString, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypePeriod, enuParamType.enuParamTypePlot
+            Case enuParamType.enuParamTypeString, enuParamType.enuParamTypePlot
                 moPlottable.ParameterValueString(e.RowIndex) = sValue
+            Case enuParamType.enuParamTypeEnum
+                If moPlottable.ParameterDisplayEnum(e.RowIndex, Nothing, Nothing) > 0 Then
+                    moPlottable.ParameterValueEnum(e.RowIndex) = sValue
+                ElseIf IsNumeric(sValue) Then
+                    moPlottable.ParameterValue(e.RowIndex) = CSng(sValue)
+                End If
             Case Else
                 If Not IsNumeric(sValue) Then
                     mbLoading = True

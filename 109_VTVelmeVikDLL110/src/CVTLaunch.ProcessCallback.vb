@@ -74,7 +74,7 @@ Partial Public Class CVTLaunch
         sPassword = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Password", "")
         sDatafeedName = sService
         sLibrary = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Library", "")
-        sProgID = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_ProgID", "")
+        sProgID = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_ProgID", New VelnoMex.CPlugins().ObjectRT(sService))
         sHostName = goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Host", "")
         nTimeout = CShort(goGlobals.goIni.LoadData(INI_SECT_DATA, sService & "_Timeout", 30))
     End Sub

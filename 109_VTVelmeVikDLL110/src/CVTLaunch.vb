@@ -239,9 +239,22 @@ Partial Public Class CVTLaunch
         oDataServer.EOD = Not goProfile.IsRTProfile
         oDataServer.ResetPCsToLoad()
         oDataServer.AddPCToLoad(New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False)
+        ' The program's timeframes (CUtility's, which the alerts and the easy setups' columns read)
+        ' are the profile's, kept in its Timeframes section.
+        goProfileIni.SaveData("Timeframes", "NumTimeframes", goVote.NumPeriods)
         For nIndex As Integer = 0 To goVote.NumPeriods - 1
             oDataServer.AddPCToLoad(goVote.Period(nIndex), False)
+            With goVote.Period(nIndex)
+                goProfileIni.SaveData("Timeframes", "Periodicity_" & nIndex, CInt(.Periodicity))
+                goProfileIni.SaveData("Timeframes", "Compression_" & nIndex, CInt(.Compression))
+                goProfileIni.SaveData("Timeframes", "BasePeriodicity_" & nIndex, CInt(.BasePeriodicity))
+                goProfileIni.SaveData("Timeframes", "BaseCompression_" & nIndex, CInt(.BaseCompression))
+                goProfileIni.SaveData("Timeframes", "Parameters_" & nIndex, .Parameters)
+                goProfileIni.SaveData("Timeframes", "Voting_" & nIndex, .AnalyzeStrategies)
+                goProfileIni.SaveData("Timeframes", "Patterns_" & nIndex, .AnalyzePatterns)
+            End With
         Next
+        goGlobals.Utility.LoadAllTimeFrames(goProfileIni)
         oDataServer.InitializeDataFeedSettings()
     End Sub
 
@@ -278,6 +291,9 @@ Partial Public Class CVTLaunch
         oBrokerManager.Initialize(moSignalWatch, moDPMgr, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, 0)
         oBrokerManager.CreateEliteTraderDeferred()
         goAlertManager = oBrokerManager.AlertManager
+        ' The voting engine's trade plan and fulcrum blocks work through the brokerage's managers.
+        moVotingEngineLib.SetTradePlanManager(oBrokerManager.GlobalTradePlanManager)
+        moVotingEngineLib.SetFulcrumManager(oBrokerManager.GlobalFulcrumManager)
     End Sub
 
     ''' <summary>The command line the program was started with.</summary>

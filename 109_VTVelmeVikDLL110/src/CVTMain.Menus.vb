@@ -342,9 +342,7 @@ Partial Public Class CVTMain
                     If ErrorOccurred() Then nFailed += 1
                 Next
             Case "Indicators"
-                For Each sProgID As String In VTVotingEngine110.modSDK.gcolAllIndicators.Values
-                    oVoting.TestPlottableProperties(sProgID, False, nTests, nFailed, sResults)
-                Next
+                oCharts.TestEditPropertiesForAllPlots(False, nTests, nFailed)
             Case "EditList"
                 oVoting.TestINI(False, nTests, nFailed)
             Case "Profiles", "FileMenus"

@@ -253,9 +253,9 @@ Public Class CWorld
         moLaunch.Main.ActiveChart.Render()
     End Sub
 
-    ''' <summary>The symbol's position (long or short shares) in the focus list's Position column.</summary>
+    ''' <summary>The symbol's position changed (the brokerage wrote it into the symbol's Pos field): the charts are drawn again.</summary>
     Public Sub SetPosition(ByVal sSymbol As String, ByVal nValue As Integer) Implements IWorld.SetPosition
-        Profile.SetPosition(sSymbol, nValue)
+        UpdateWorld(True)
     End Sub
 
     Public Sub SetindIcatorValue(ByVal sSymbol As String, ByVal sIndicator As String, ByVal fValue As Single) Implements IWorld.SetindIcatorValue

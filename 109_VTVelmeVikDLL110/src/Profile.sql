@@ -27,4 +27,14 @@ CREATE TABLE [Columns] ([Class] TEXT(1), [ProfileMode] TEXT(1), [Period] TEXT(1)
     [Stocks] SMALLINT, [StocksFL] SMALLINT, [StocksFLEasy] SMALLINT, [Futures] SMALLINT, [FuturesFL] SMALLINT, [FuturesFLEasy] SMALLINT,
     [Funds] SMALLINT, [FundsFL] SMALLINT, [FundsFLEasy] SMALLINT, [RequiredFL] SMALLINT, [NirvSys] SMALLINT);
 
+-- Alerts: the profile's price, trendline, group and signal alerts (088 CVTAlertManager, a row an
+-- alert); WatchList: the symbols put on the watch list. Both empty.
+CREATE TABLE [Alerts] ([AlertID] INT, [Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(50) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [Type] INT,
+    [Periodicity] INT, [Compression] INT, [CreationDate] DATETIME, [NumBands] INT, [Date1] DATETIME, [Price1] REAL, [Date2] DATETIME,
+    [Price2] REAL, [PriceAbove] BIT, [LastLimit] REAL, [Fired] BIT, [FiredAt] REAL, [DateFired] DATETIME, [Acknowledged] BIT,
+    [DateAcknowledged] DATETIME, [Mode] INT, [TrendLine] BIT, [WAVPath] TEXT(255), [RTField] INT, [GTC] BIT, [AlertType] INT, [Status] INT,
+    [AlwaysActive] BIT, [SigDirection] INT, [SigType] INT, [Patterns] LONGTEXT, [Timeout] DOUBLE, [ShowChart] BIT, [LongIndicator] LONGTEXT,
+    [ShortIndicator] LONGTEXT, [PlayTimes] DOUBLE, [Strategy] TEXT(255));
+CREATE TABLE [WatchList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(50) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [Type] INT);
+
 COMMIT;

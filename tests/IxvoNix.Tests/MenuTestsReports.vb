@@ -1,0 +1,75 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+
+''' <summary>
+''' File > Print Reports (mdiMain's handler, as the menu calls it; the first commit's designer keeps
+''' the item hidden): the report setup opens on the example profile's strategy, and the strategy's
+''' performance summary is produced from the orders the analysis of ACME saved.
+''' </summary>
+Public Class MenuTestsReports
+
+    ''' <summary>The window of the named type once shown, handed to oSeen and closed, while oAction runs.</summary>
+    Private Shared Function Seen(ByVal sType As String, ByVal oAction As Action, ByVal oSeen As Action(Of Form)) As Form
+        Dim oFound As Form = Nothing
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    oFound = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = sType)
+                                    If oFound Is Nothing Then Exit Sub
+                                    oTimer.Stop()
+                                    oSeen(oFound)
+                                    oFound.Close()
+                                End Sub
+        oTimer.Start()
+        oAction()
+        WaitFor(Function() Not oFound Is Nothing, 3)
+        oTimer.Dispose()
+        Return oFound
+    End Function
+
+    <Fact>
+    Public Sub PrintReportsOpensOnTheExampleStrategyAndShowsItsSummary()
+        Dim oMain As IxvoNix.mdiMain = Program.Main()
+        ' The strategies folder as the build lays it out; the example profile (re)opened loads its strategy.
+        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        Converted().mnuFileOpenProfileClick("Default")
+        ' ACME analysed with its strategies and back-test, as the analysis server asks the launcher.
+        Dim oCallback As IOTProcessCallback = goOTProcessCallback
+        oCallback.CmdRequestAddSymbolToAnalyze("", "", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock,
+                                               enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies Or enuSymbolCommand.enuSymbolAnalyzeForceBT,
+                                               enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass.enuAnalyze)
+        oCallback.ProcessCommands(False, True)
+        ' The strategy's orders, which the reports read, are saved (a row a symbol).
+        Dim oResults As DAO.Database = modUtility.goDBEngine().OpenDatabase(Path.Combine(msDir, "Results", "Default.otr"))
+        Assert.Equal(1, oResults.OpenRecordset("SELECT * FROM [Orders_Example]").RecordCount)
+        oResults.Close()
+
+        Dim sStrategy As String = Nothing, sParameters As String = Nothing
+        Dim oSummary As DataView = Nothing
+        Seen("frmReportSetup", Sub() oMain.mnuPrintReports_Click(Nothing, EventArgs.Empty),
+             Sub(oSetup)
+                 sStrategy = oSetup.Controls.Find("cmbStrategy", True)(0).Text
+                 CType(oSetup.Controls.Find("lstProfileReports", True)(0), ListBox).SelectedIndex = 0
+                 ' The timeframe the analysis ran in (the list starts at the profile's first, 1 minute).
+                 Dim oPeriods As ComboBox = CType(oSetup.Controls.Find("ctlCmbPC", True)(0), ComboBox)
+                 oPeriods.SelectedIndex = oPeriods.FindStringExact(CProfile.GetPeriod(enuPeriodicity.enuPeriodDaily, 1).Description)
+                 Seen("frmReport", Sub() CType(oSetup.Controls.Find("cmdView", True)(0), Button).PerformClick(),
+                      Sub(oReport)
+                          sParameters = oReport.Controls.Find("crvReport", True)(0).Controls.OfType(Of TextBox)().First().Text
+                          Dim oTab As TabPage = oReport.Controls.Find("crvReport", True)(0).Controls.OfType(Of TabControl)().First().TabPages.Cast(Of TabPage)().First(Function(t) t.Text = "Perf_Summ_Both")
+                          oSummary = CType(oTab.Controls.OfType(Of DataGridView)().First().DataSource, DataView)
+                      End Sub)
+             End Sub)
+
+        Assert.Equal("Example", sStrategy)
+        Assert.True(oSummary IsNot Nothing, LoggedErrors())
+        Assert.Contains("PROFILE_NAME: Default", sParameters)
+        Assert.Contains("PERIODICITY: Daily", sParameters)
+        Dim oRow As DataRowView = oSummary.Cast(Of DataRowView)().First(Function(r) CStr(r("Item")) = "Example")
+        Assert.True(CInt(oRow("BTTotalTrades")) + CInt(oRow("FTTotalTrades")) > 0, LoggedErrors())
+    End Sub
+
+End Class
