@@ -204,6 +204,8 @@ Public Class frmEditAlert
             .RTField = nType
             If msGroup.Length > 0 Then
                 .Symbol = msGroup
+                ' A group's alert is kept as a composite symbol's, as the alert manager loads group alerts.
+                .SymbolType = enuSymbolType.enuSymbolTypeComposite
             ElseIf IsAnySymbolType(nType) Then
                 .Symbol = CAlertUtil.AllSymbols
                 .Country = CAlertUtil.DefaultCountry

@@ -797,8 +797,8 @@ Partial Public Class frmSymbol
 
            cmbBaseSymbol.Text = ""
 
-           'set combos to default values
-           cmbSymbolType.SelectedIndex = 0
+           'set combos to default values (the type list is filled here too: the dialog is reset before its first InitSymbol)
+           InitializeType()
 
        End Sub
 

@@ -31,7 +31,7 @@ Partial Public Class frmSymbolList
 	''' Group name to its row in the profile outline, filled when AddSymbolToControl creates a
 	''' group.
 	''' </summary>
-	Private moSourceGroupList As SortedList(Of String, Short)
+	Private moSourceGroupList As New SortedList(Of String, Short)
 	Public WithEvents otlProfile As AxMSOutl.AxOutline
 	Friend WithEvents fraSymbolDB As System.Windows.Forms.GroupBox
 	Public WithEvents cmbList As System.Windows.Forms.ComboBox

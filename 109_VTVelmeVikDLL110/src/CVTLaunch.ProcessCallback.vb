@@ -60,10 +60,10 @@ Partial Public Class CVTLaunch
         Return CType(masDataSources.Clone(), String())
     End Function
 
-    ''' <summary>The data settings' service (OmniData), else the program's own store.</summary>
+    ''' <summary>The OmniData store when the data settings' service is OmniData with its batch download, else the program's own store (a live feed's symbols are Dalriza's, as CUtility.GetDataSourceId and CProfile.CheckSymbolsDataSource name them).</summary>
     Public Function GetDefaultDataSource() As String Implements IOTProcessCallback.GetDefaultDataSource
         Dim sService As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService", "")
-        If String.Compare(sService, "omniData", True) = 0 Then Return "OmniData"
+        If String.Compare(sService, "omniData", True) = 0 AndAlso goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService_BatchDownload", False) Then Return "OmniData"
         Return "Dalriza"
     End Function
 
@@ -658,6 +658,7 @@ Partial Public Class CVTLaunch
         If Not moMain Is Nothing Then moMain.CloseAllCharts()
         OpenProfile(sProfilePath)
         LoadTimeframes()
+        LoadAlerts()
         If moMain Is Nothing Then Exit Sub
         moMain.UI.SetProfileCaption(goProfile.Name, goProfile.ProfileDatabase, True)
         moMain.UI.UpdateRecentFileList(goProfile.ProfileDatabase)

@@ -283,6 +283,14 @@ Partial Public Class CVTLaunch
         goMarketScans = oMarketScans
     End Sub
 
+    ''' <summary>The open profile's alerts and watch list, which the alert manager keeps in the profile.</summary>
+    Friend Sub LoadAlerts()
+        Dim oAlerts As VTBrokerageEngine110.CVTAlertManager = TryCast(goAlertManager, VTBrokerageEngine110.CVTAlertManager)
+        If oAlerts Is Nothing Then Exit Sub
+        oAlerts.Terminate()
+        oAlerts.Initialize(goBrokerManager.DataManager, goBrokerManager.AnalyzeManager)
+    End Sub
+
     ''' <summary>The brokerage engine over Brokerage\Brokerage.otd, notifying the signal watch.</summary>
     Private Sub StartBrokerage()
         Dim oBrokers As New VTBrokerageEngine110.CBrokerManager
@@ -291,6 +299,7 @@ Partial Public Class CVTLaunch
         oBrokerManager.Initialize(moSignalWatch, moDPMgr, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, moSignalWatch, 0)
         oBrokerManager.CreateEliteTraderDeferred()
         goAlertManager = oBrokerManager.AlertManager
+        LoadAlerts()
         ' The voting engine's trade plan and fulcrum blocks work through the brokerage's managers.
         moVotingEngineLib.SetTradePlanManager(oBrokerManager.GlobalTradePlanManager)
         moVotingEngineLib.SetFulcrumManager(oBrokerManager.GlobalFulcrumManager)

@@ -64,10 +64,10 @@ Partial Public Class CVTMain
 
     ''' <summary>The symbol moves to the group (joins the profile in it when it isn't there).</summary>
     Private Sub MoveToGroup(ByVal tSymbol As tSymbol, ByVal sGroup As String, Optional ByVal bCopy As Boolean = False)
-        If Not bCopy Then goWorld.RemoveSymbol(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, tSymbol.sGroup, False)
         Dim bGroupAdded, bExists As Boolean
         Dim sSource As String = String.Empty, sPath As String = String.Empty
         CType(goWorld, CWorld).GetDataSource(tSymbol.sSymbol, sSource, sPath)
+        If Not bCopy Then goWorld.RemoveSymbol(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, tSymbol.sGroup, False)
         goWorld.AddSymbol(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, tSymbol.sName, tSymbol.sSymbol, sGroup, 0, sSource, sPath, bGroupAdded, bExists, False)
     End Sub
 

@@ -89,8 +89,9 @@ Partial Public Class CVTMain
         RegisterMainWindow()
         moUI.EnableTimers(True)
         mbInitialized = True
-        RefreshFocusList()
+        ' The charts first: opening them loads their symbols' bars, whose last values the list shows.
         OpenProfileCharts()
+        RefreshFocusList()
         Return True
     End Function
 
@@ -241,6 +242,8 @@ Partial Public Class CVTMain
             mcolWindows.Clear()
             If Not goBrokerManager Is Nothing Then goBrokerManager.Shutdown()
             If Not modMain.goDataServer Is Nothing Then modMain.goDataServer.CloseConnection()
+            ' The OmniData library the start initialized: its thread pool's monitor thread would keep the process alive.
+            Call New QuariVex.CNSDataLib().Terminate()
             goGlobals.gbExit = True
             If nMethod = enumShutdownMethod.enuFileExit OrElse nMethod = enumShutdownMethod.enuExitOT Then
                 moUI.CloseMe()

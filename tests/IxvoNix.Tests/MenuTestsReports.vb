@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports ZenveLor
 Imports VelnoMex
@@ -36,22 +37,35 @@ Public Class MenuTestsReports
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
         File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Converted().mnuFileOpenProfileClick("Default")
-        ' ACME analysed with its strategies and back-test, as the analysis server asks the launcher.
+        ' ACME's daily chart opened as the start opens it (its bars loaded), then ACME analysed with its
+        ' strategies and back-test, as the analysis server asks the launcher.
+        Dim atSymbols() As tSymbol = Nothing
+        goWorld.GetAllSymbols(atSymbols)
+        Dim oWindow As Object = GetType(VTVelmeVikDLL110.CVTMain).GetMethod("OpenChart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Converted(), New Object() {atSymbols.First(Function(t) t.sSymbol = "ACME"), enuPeriodicity.enuPeriodDaily, 1S})
+        Dim oChart As IGalmeLia = CType(oWindow.GetType().GetProperty("Chart", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oWindow), IGalmeLia)
+        Assert.True(WaitFor(Function() oChart.DP IsNot Nothing AndAlso oChart.DP.NumRec > 0), LoggedErrors())
         Dim oCallback As IOTProcessCallback = goOTProcessCallback
         oCallback.CmdRequestAddSymbolToAnalyze("", "", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock,
                                                enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies Or enuSymbolCommand.enuSymbolAnalyzeForceBT,
                                                enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass.enuAnalyze)
         oCallback.ProcessCommands(False, True)
+        GetType(VTVelmeVikDLL110.CVTMain).GetMethod("CloseChart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Converted(), New Object() {oWindow})
         ' The strategy's orders, which the reports read, are saved (a row a symbol).
         Dim oResults As DAO.Database = modUtility.goDBEngine().OpenDatabase(Path.Combine(msDir, "Results", "Default.otr"))
         Assert.Equal(1, oResults.OpenRecordset("SELECT * FROM [Orders_Example]").RecordCount)
         oResults.Close()
 
         Dim sStrategy As String = Nothing, sParameters As String = Nothing
+        Dim nPanelsOnSymbolTab As Integer = -1
         Dim oSummary As DataView = Nothing
         Seen("frmReportSetup", Sub() oMain.mnuPrintReports_Click(Nothing, EventArgs.Empty),
              Sub(oSetup)
                  sStrategy = oSetup.Controls.Find("cmbStrategy", True)(0).Text
+                 ' The time frame's panel follows the tab of reports chosen.
+                 Dim oTabs As TabControl = CType(oSetup.Controls.Find("tabReportsSelection", True)(0), TabControl)
+                 oTabs.SelectedIndex = 1
+                 nPanelsOnSymbolTab = oTabs.TabPages(1).Controls.Find("pnlTimeFrame", True).Length
+                 oTabs.SelectedIndex = 0
                  CType(oSetup.Controls.Find("lstProfileReports", True)(0), ListBox).SelectedIndex = 0
                  ' The timeframe the analysis ran in (the list starts at the profile's first, 1 minute).
                  Dim oPeriods As ComboBox = CType(oSetup.Controls.Find("ctlCmbPC", True)(0), ComboBox)
@@ -65,6 +79,7 @@ Public Class MenuTestsReports
              End Sub)
 
         Assert.Equal("Example", sStrategy)
+        Assert.Equal(1, nPanelsOnSymbolTab)
         Assert.True(oSummary IsNot Nothing, LoggedErrors())
         Assert.Contains("PROFILE_NAME: Default", sParameters)
         Assert.Contains("PERIODICITY: Daily", sParameters)

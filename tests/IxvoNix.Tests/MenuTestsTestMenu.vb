@@ -57,11 +57,11 @@ Public Class MenuTestsTestMenu
         File.Delete(Path.Combine(msDir, "Strategies", "Default.ots"))
         ' An old profile (its systems' flags and parameters, its model's name) and its model (the stops').
         Const sCreate As String = ";LANGID=0x0409;CP=1252;COUNTRY=0"
-        Directory.CreateDirectory(Path.Combine(msDir, "Profiles"))
+        Directory.CreateDirectory(Path.Combine(msDir, "PROFILES"))
         Directory.CreateDirectory(Path.Combine(msDir, "Models"))
-        File.Delete(Path.Combine(msDir, "Profiles", "Default.otp"))
+        File.Delete(Path.Combine(msDir, "PROFILES", "Default.otp"))
         File.Delete(Path.Combine(msDir, "Models", "Made.otm"))
-        Dim oOld As DAO.Database = modUtility.goDBEngine.CreateDatabase(Path.Combine(msDir, "Profiles", "Default.otp"), sCreate)
+        Dim oOld As DAO.Database = modUtility.goDBEngine.CreateDatabase(Path.Combine(msDir, "PROFILES", "Default.otp"), sCreate)
         oOld.Execute("CREATE TABLE [Systems] ([Name] TEXT(50), [Test] INTEGER, [Optimize] INTEGER, [Force] INTEGER, [OptParam0] INTEGER, [FixParam0] SINGLE)")
         oOld.Execute("INSERT INTO [Systems] VALUES ('DMI', 1, 0, 1, 1, 9)")
         oOld.Execute("CREATE TABLE [INI] ([Section] TEXT(50), [Item] TEXT(50), [DataString] TEXT(50), [DataBoolean] BIT, [DataSingle] SINGLE)")

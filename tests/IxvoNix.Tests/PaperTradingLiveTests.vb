@@ -1,0 +1,111 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+
+''' <summary>
+''' Paper trading on the feed's ticks, the way a user gets there: a new profile, the feed chosen in
+''' the data settings, a symbol the feed carries added to the focus list, the feed initialized,
+''' the symbol's chart opened, and a market order placed from the Portfolio window.
+''' </summary>
+Public Class PaperTradingLiveTests
+
+    Private Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
+        Return oForm.Controls.Find(sName, True).Single()
+    End Function
+
+    Private Shared Function Item(ByVal sName As String) As ToolStripItem
+        Return CType(GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(Program.Main()), ToolStripItem)
+    End Function
+
+    ''' <summary>The next visible window whose title fits (a dialog in its own message loop) is handed to fnFill.</summary>
+    Private Shared Function WhenShown(ByVal fnFits As Func(Of Form, Boolean), ByVal fnFill As Action(Of Form), Optional ByVal bRepeat As Boolean = False) As Timer
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oForm As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso fnFits(f))
+                                    If oForm Is Nothing Then Exit Sub
+                                    If Not bRepeat Then oTimer.Dispose()
+                                    fnFill(oForm)
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
+    Private Shared Function Controls(ByVal oParent As Control) As IEnumerable(Of Control)
+        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
+    End Function
+
+    <Fact>
+    Public Sub AMarketOrderForAFeedSymbolFillsOnItsLastTick()
+        Program.Main()
+        Dim sErrors As String = LoggedErrors()
+        ' A message box (the portfolio's "Order could not be placed") is noted and closed.
+        Dim colMessages As New List(Of String)
+        Dim oMessages As Timer = WhenShown(Function(f) f.GetType().FullName.Contains("MessageBox"), Sub(f)
+                                                                                                      colMessages.Add(f.Text)
+                                                                                                      f.Close()
+                                                                                                  End Sub, True)
+        Converted().mnuFileNewClick(Path.Combine(msDir, "PROFILES", "Live.vtp"))
+        goGlobals.goIni.SaveData("Data Settings", "RTService", "omniData")
+        Try
+            ' Focus list popup > Add Symbol...: the symbol typed in its input box.
+            WhenShown(Function(f) f.Text = "Add Symbol", Sub(f)
+                                                             Controls(f).OfType(Of TextBox)().Single().Text = "IBM"
+                                                             Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                                                         End Sub)
+            Converted().mnuPopupAddSymbolClick()
+            Dim atSymbols() As tSymbol = Nothing
+            goWorld.GetAllSymbols(atSymbols)
+            Dim tIBM As tSymbol = atSymbols.Single(Function(t) t.sSymbol = "IBM")
+
+            Item("mnuToolsInitializeDatafeed").PerformClick()
+            Converted().ReplaceChart("IBM", True, False)
+            Dim oData As VTProcess110.CRTData = VTProcess110.modMain.goDataServer.GetReference("IBM", tIBM.sCountry, tIBM.sExchange, enuSymbolType.enuSymbolTypeStock, Nothing)
+            Dim oRT As IOTRTData = CType(oData, IOTRTData)
+            Assert.True(WaitFor(Function() oRT.DP(enuPeriodicity.enuPeriodDaily, 1) IsNot Nothing AndAlso oRT.DP(enuPeriodicity.enuPeriodDaily, 1).NumRec > 0 AndAlso oRT.StreamingData, 20), "no bars or ticks: " & oData.DataSource)
+
+            Item("mnuViewBrokerage").PerformClick()
+            Dim oWindow As Form = OpenForms(Of Form)().Single(Function(f) f.GetType().FullName = "VTBrokerageUI110.frmBrokerManager")
+            Dim oClient As IBrokerClient = goBrokerManager.DefaultBroker
+            WhenShown(Function(f) f.GetType().FullName = "VTBrokerageUI110.frmAccountSetup", Sub(f)
+                                                                                                 Ctl(f, "txtAccountName").Text = "Live"
+                                                                                                 Ctl(f, "txtAccountNumber").Text = "L1"
+                                                                                                 CType(Ctl(f, "cmdOk"), Button).PerformClick()
+                                                                                             End Sub)
+            CType(Ctl(oWindow, "cmdAddAccount"), Button).PerformClick()
+            ' The window's account is the new one.
+            Dim oAccounts As ComboBox = CType(Ctl(oWindow, "cmbAccount"), ComboBox)
+            oAccounts.SelectedIndex = oAccounts.Items.Cast(Of Object)().ToList().FindIndex(Function(o) oAccounts.GetItemText(o).StartsWith("Live"))
+            WhenShown(Function(f) f.GetType().FullName = "VTBrokerageUI110.frmOrderSetup", Sub(f)
+                                                                                               Ctl(f, "txtSymbol").Text = "IBM"
+                                                                                               Ctl(f, "txtQuantity").Text = "100"
+                                                                                               CType(Ctl(f, "cmdOk"), Button).PerformClick()
+                                                                                           End Sub)
+            Dim bInSession As Boolean = oRT.TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(Now)
+            goBrokerManager.ShowOrderInfo()
+            CType(Ctl(oWindow, "cmdPlaceOrder"), Button).PerformClick()
+            Dim dLast As Double = oRT.GetRTFieldDouble(enuField.enuFieldLast)
+            VTProcess110.modMain.goDataServer.FreeReference(oData, Nothing)
+            oWindow.Close()
+
+            Assert.Empty(colMessages)
+            Assert.Equal(sErrors, LoggedErrors())
+            If bInSession Then
+                ' Filled at once on the last trade the feed sent; cash less the cost and the 0.01 a share commission.
+                Dim oPosition As IPositionManager = oClient.OpenPositionCollection.Position("Live", "IBM", tIBM.sCountry, tIBM.sExchange, enuSymbolType.enuSymbolTypeStock)
+                Assert.Equal(100.0F, oPosition.Positions(0).AggregateQuantity)
+                Assert.Equal(dLast, oPosition.Positions(0).EntryPrice, 2)
+                Assert.Equal(100000.0 - 100 * oPosition.Positions(0).EntryPrice - 1, oClient.AccountCollection.Account("Live").CurrentCash, 6)
+            Else
+                ' Outside the session it waits as a market-on-open order.
+                Assert.Equal(1, oClient.OpenOrderCollection.OrdersByAccount("Live").Count)
+            End If
+        Finally
+            oMessages.Dispose()
+            Item("mnuToolsDisconnect").PerformClick()
+            goGlobals.goIni.SaveData("Data Settings", "RTService", "None")
+            Converted().mnuFileOpenProfileClick("Default")
+        End Try
+    End Sub
+
+End Class
