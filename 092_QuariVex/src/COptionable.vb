@@ -33,6 +33,7 @@ Public Class COptionable
       moHistCallChain = New SortedList(Of String, IOptionContract)
       moHistPutChain = New SortedList(Of String, IOptionContract)
       mcolContracts = New Dictionary(Of String, IOptionContract)
+      matHistory = New TypeOptionableHistoryRecord() {}
       mnSortField = IOptionable.enuSortingField.[Default]
    End Sub
 

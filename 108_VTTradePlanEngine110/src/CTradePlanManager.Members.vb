@@ -9,7 +9,7 @@ Partial Public Class CTradePlanManager
 
     Private Const TEMPLATE_TABLE As String = "TemplateData"
     Private Const INI_SECTION As String = "TradePlans"
-    Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultTemplate"
+    Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultPlan"
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
 

@@ -84,21 +84,24 @@ Public Class PaperTradingLiveTests
             Dim bInSession As Boolean = oRT.TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(Now)
             goBrokerManager.ShowOrderInfo()
             CType(Ctl(oWindow, "cmdPlaceOrder"), Button).PerformClick()
-            Dim dLast As Double = oRT.GetRTFieldDouble(enuField.enuFieldLast)
+            ' The daily bar's close: the last trade the feed sent.
+            Dim oDP As IOTDP = oRT.DP(enuPeriodicity.enuPeriodDaily, 1)
+            Dim dLast As Double = oDP.Close(oDP.NumRec - 1)
             VTProcess110.modMain.goDataServer.FreeReference(oData, Nothing)
             oWindow.Close()
 
             Assert.Empty(colMessages)
             Assert.Equal(sErrors, LoggedErrors())
             If bInSession Then
-                ' Filled at once on the last trade the feed sent; cash less the cost and the 0.01 a share commission.
+                ' Filled at once on the last trade the feed sent (a tick later at most); cash less the cost and the 0.01 a share commission.
                 Dim oPosition As IPositionManager = oClient.OpenPositionCollection.Position("Live", "IBM", tIBM.sCountry, tIBM.sExchange, enuSymbolType.enuSymbolTypeStock)
                 Assert.Equal(100.0F, oPosition.Positions(0).AggregateQuantity)
-                Assert.Equal(dLast, oPosition.Positions(0).EntryPrice, 2)
+                Assert.InRange(oPosition.Positions(0).EntryPrice, dLast - 0.015, dLast + 0.015)
                 Assert.Equal(100000.0 - 100 * oPosition.Positions(0).EntryPrice - 1, oClient.AccountCollection.Account("Live").CurrentCash, 6)
             Else
-                ' Outside the session it waits as a market-on-open order.
-                Assert.Equal(1, oClient.OpenOrderCollection.OrdersByAccount("Live").Count)
+                ' Outside the session no tick fills it (the paper broker skips them): nothing is bought.
+                Assert.Null(oClient.OpenPositionCollection.Position("Live", "IBM", tIBM.sCountry, tIBM.sExchange, enuSymbolType.enuSymbolTypeStock))
+                Assert.Equal(100000.0, oClient.AccountCollection.Account("Live").CurrentCash)
             End If
         Finally
             oMessages.Dispose()

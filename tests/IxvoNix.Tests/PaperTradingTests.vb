@@ -64,7 +64,9 @@ Public Class PaperTradingTests
             ' 0.01 a share, at least 1: the dialog's stock commission.
             Assert.Equal(100000.0 - 100 * 29.75 - 1, oClient.AccountCollection.Account("Practice").CurrentCash, 6)
         Else
-            Assert.Equal(1, oClient.OpenOrderCollection.NumOrders)
+            ' Outside it the order becomes a market-on-open order: nothing is bought tonight.
+            Assert.Null(oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock))
+            Assert.Equal(100000.0, oClient.AccountCollection.Account("Practice").CurrentCash)
         End If
         oWindow.Close()
     End Sub

@@ -45,12 +45,23 @@ Public Class FeedTests
             Dim nBars As Integer = oDP.NumRec
             Assert.True(nBars > 0, ErrorLog())
 
-            ' A trade after the history: today's bar closes at it and spans it.
-            WaitFor("a trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) <> Date.MinValue AndAlso oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
-            Dim fLast As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast))
-            Assert.Equal(nBars, oDP.NumRec)
-            Assert.Equal(oData.GetRTFieldDate(enuField.enuFieldTradeTime).Date, oDP.Date(oDP.NumRec - 1).Date)
-            Assert.InRange(fLast, oDP.Low(oDP.NumRec - 1), oDP.High(oDP.NumRec - 1))
+            ' A trade after the history, and the next one (so the first has gone through the bars).
+            Dim aBar() As Single = {oDP.Open(nBars - 1), oDP.High(nBars - 1), oDP.Low(nBars - 1), oDP.Close(nBars - 1)}
+            WaitFor("a trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) <> Date.MinValue)
+            Dim dTrade As Date = oData.GetRTFieldDate(enuField.enuFieldTradeTime)
+            WaitFor("the next trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) > dTrade)
+            If oDP.TradePeriodPC.InSession(dTrade) Then
+                ' In the session today's bar closes at the trade and spans it.
+                WaitFor("the bar at the trade", Function() oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
+                Dim fLast As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast))
+                Assert.Equal(nBars, oDP.NumRec)
+                Assert.Equal(oData.GetRTFieldDate(enuField.enuFieldTradeTime).Date, oDP.Date(oDP.NumRec - 1).Date)
+                Assert.InRange(fLast, oDP.Low(oDP.NumRec - 1), oDP.High(oDP.NumRec - 1))
+            Else
+                ' Out of the session (the feed trades at any hour) the daily bars drop the trade.
+                Assert.Equal(nBars, oDP.NumRec)
+                Assert.Equal(aBar, {oDP.Open(nBars - 1), oDP.High(nBars - 1), oDP.Low(nBars - 1), oDP.Close(nBars - 1)})
+            End If
             oServer.Terminate()
         End Using
     End Sub
