@@ -12,11 +12,6 @@ Imports VelnoMex
 Public Class MenuTestsEditViewTools
 
     ''' <summary>A menu item of the main window by its name (most are Friend to the program).</summary>
-    Private Shared Function Item(ByVal sName As String) As ToolStripItem
-        Dim oProperty As Reflection.PropertyInfo = GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-        Return CType(oProperty.GetValue(Program.Main()), ToolStripItem)
-    End Function
-
     ''' <summary>The type of the window the command showed (Nothing when none did).</summary>
     Private Shared Function Shown(ByVal sItem As String) As String
         Return ChooseWithDialog(Of Form)(Item(sItem))?.GetType().FullName

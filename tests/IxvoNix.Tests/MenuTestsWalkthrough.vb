@@ -9,11 +9,6 @@ Imports VelnoMex
 ''' </summary>
 Public Class MenuTestsWalkthrough
 
-    Private Shared Function Item(ByVal sName As String) As ToolStripItem
-        Dim oProperty As Reflection.PropertyInfo = GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-        Return CType(oProperty.GetValue(Program.Main()), ToolStripItem)
-    End Function
-
     Private Shared Function Rows(ByVal sSQL As String) As Integer
         Dim oRS As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset(sSQL)
         Dim nRows As Integer

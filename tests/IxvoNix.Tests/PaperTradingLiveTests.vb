@@ -10,14 +10,6 @@ Imports VelnoMex
 ''' </summary>
 Public Class PaperTradingLiveTests
 
-    Private Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
-        Return oForm.Controls.Find(sName, True).Single()
-    End Function
-
-    Private Shared Function Item(ByVal sName As String) As ToolStripItem
-        Return CType(GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(Program.Main()), ToolStripItem)
-    End Function
-
     ''' <summary>The next visible window whose title fits (a dialog in its own message loop) is handed to fnFill.</summary>
     Private Shared Function WhenShown(ByVal fnFits As Func(Of Form, Boolean), ByVal fnFill As Action(Of Form), Optional ByVal bRepeat As Boolean = False) As Timer
         Dim oTimer As New Timer With {.Interval = 50}
@@ -29,10 +21,6 @@ Public Class PaperTradingLiveTests
                                 End Sub
         oTimer.Start()
         Return oTimer
-    End Function
-
-    Private Shared Function Controls(ByVal oParent As Control) As IEnumerable(Of Control)
-        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
     End Function
 
     <Fact>

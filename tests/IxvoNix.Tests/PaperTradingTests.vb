@@ -9,10 +9,6 @@ Imports VelnoMex
 ''' </summary>
 Public Class PaperTradingTests
 
-    Private Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
-        Return oForm.Controls.Find(sName, True).Single()
-    End Function
-
     ''' <summary>The next dialog of that type to show (it waits in its own message loop) is filled in by fnFill.</summary>
     Private Shared Sub WhenShown(ByVal sType As String, ByVal fnFill As Action(Of Form))
         Dim oTimer As New Timer With {.Interval = 50}
@@ -70,10 +66,6 @@ Public Class PaperTradingTests
         End If
         oWindow.Close()
     End Sub
-
-    Private Shared Function Item(ByVal sName As String) As ToolStripItem
-        Return CType(GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic).GetValue(Program.Main()), ToolStripItem)
-    End Function
 
     <Fact>
     Public Sub TheFeedChosenInTheDataSettingsConnects()

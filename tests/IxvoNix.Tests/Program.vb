@@ -94,6 +94,22 @@ Friend Module Program
         Return oCondition()
     End Function
 
+    ''' <summary>A command of mdiMain's menus or popups, by its name.</summary>
+    Friend Function Item(ByVal sName As String) As ToolStripItem
+        Dim oProperty As Reflection.PropertyInfo = GetType(IxvoNix.mdiMain).GetProperty(sName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+        Return CType(oProperty.GetValue(Program.Main()), ToolStripItem)
+    End Function
+
+    ''' <summary>The window's control of that name, at any depth.</summary>
+    Friend Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
+        Return oForm.Controls.Find(sName, True).Single()
+    End Function
+
+    ''' <summary>The control's controls, at any depth.</summary>
+    Friend Function Controls(ByVal oParent As Control) As IEnumerable(Of Control)
+        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
+    End Function
+
     ''' <summary>The open windows of a type.</summary>
     Friend Function OpenForms(Of T As Form)() As List(Of T)
         Return Application.OpenForms.OfType(Of T)().ToList()

@@ -14,10 +14,6 @@ Public Class SymbolListAddTests
         Return CType(oForm.Controls.Find(sName, True).Single(), T)
     End Function
 
-    Private Shared Function Controls(ByVal oParent As Control) As IEnumerable(Of Control)
-        Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
-    End Function
-
     <Fact>
     Public Sub ASymbolInNoListIsAddedThroughTheAddSymbolDialog()
         Program.Main()
