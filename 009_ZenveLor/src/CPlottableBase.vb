@@ -575,6 +575,28 @@ Public MustInherit Class CPlottableBase
         mbParamDisplaySet = True
     End Sub
 
+    ''' <summary>
+    ''' Gives enum parameter nParamID the choices of oEnumType (its names, in the order of their
+    ''' values); the other parameters keep theirs, and the display and optimization ranges stay.
+    ''' </summary>
+    Protected Sub InitializeParameterEnum(ByVal nParamID As Integer, ByVal oEnumType As Type)
+        Dim aoValues As Array = [Enum].GetValues(oEnumType)
+        Dim anValues(aoValues.Length - 1) As Integer
+        For nIdx As Integer = 0 To aoValues.Length - 1
+            anValues(nIdx) = Convert.ToInt32(aoValues.GetValue(nIdx))
+        Next nIdx
+        InitializeParameterEnum(nParamID, anValues, [Enum].GetNames(oEnumType))
+    End Sub
+
+    Protected Sub InitializeParameterEnum(ByVal nParamID As Integer, ByVal anValues() As Integer, ByVal asNames() As String)
+        If manEnumCount Is Nothing OrElse manEnumCount.Length < mnNumParameters Then ReDim Preserve manEnumCount(mnNumParameters - 1)
+        If manEnumValues Is Nothing OrElse manEnumValues.Length < mnNumParameters Then ReDim Preserve manEnumValues(mnNumParameters - 1)
+        If masEnumNames Is Nothing OrElse masEnumNames.Length < mnNumParameters Then ReDim Preserve masEnumNames(mnNumParameters - 1)
+        manEnumCount(nParamID) = asNames.Length
+        manEnumValues(nParamID) = anValues
+        masEnumNames(nParamID) = asNames
+    End Sub
+
     Protected Sub InitializeParameterDisplaySettings(ByVal afMinDisplayValue() As Single, ByVal afMaxDisplayValue() As Single, ByVal abParamUsesUnit() As Boolean)
         InitializeParameterDisplaySettings(afMinDisplayValue, afMaxDisplayValue, abParamUsesUnit, Nothing, Nothing, Nothing)
     End Sub

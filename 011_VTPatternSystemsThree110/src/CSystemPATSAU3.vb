@@ -22,8 +22,9 @@ Public Class CSystemPATSAU3
         moPattern = New CPatternSaucer3
         InitializeDescription("Saucer Pattern 3", "PATSAU3", "Long at the close of the bar that completes a saucer, short at a rounded top, with the settings of the saucer pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(2, New String() {"Rounded Top", "Saucer"})
     End Sub
 

@@ -19,8 +19,9 @@ Public Class CSystemPATTDL
         moPattern = New CPatternTrendlines3
         InitializeDescription("Trendline Pattern", "PATTDL", "Long when price breaks a trend line upward, short when it breaks one downward, for lines between the minimum and maximum length, with the settings of the trend-line pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(6, New String() {"Bearish Line", "Bullish Line", "Bearish Extension", "Bullish Extension", "Forming Line", "ATR Band"})
         InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(Function(i) moPattern.MeasurementName(i)).ToArray())
     End Sub

@@ -273,26 +273,37 @@ Public Module modPatternSystemUtils
     ''' <summary>
     ''' The parameters of a system that hands its own, in order, to the editable parameters of
     ''' oPattern (as the systems' CreateSignals copy them) and reads the one after them as the
-    ''' pattern power: names, types and defaults as the pattern has them, the power off (every
-    ''' strength). Returns their number.
+    ''' pattern power: names, types, defaults and enum choices as the pattern has them, the power
+    ''' off (every strength). Returns their number.
     ''' </summary>
-    Public Function PatternSystemParameters(ByVal oPattern As CPatternBase, ByRef asName() As String, ByRef anType() As enuParamType, ByRef afDefault() As Single) As Integer
+    Public Function PatternSystemParameters(ByVal oPattern As CPatternBase, ByRef asName() As String, ByRef anType() As enuParamType, ByRef afDefault() As Single, ByRef anEnumCount() As Integer, ByRef anEnumValues()() As Integer, ByRef asEnumNames()() As String) As Integer
         Dim lstName As New List(Of String), lstType As New List(Of enuParamType), lstDefault As New List(Of Single)
+        Dim lstEnumCount As New List(Of Integer), lstEnumValues As New List(Of Integer()), lstEnumNames As New List(Of String())
 
         For i As Integer = 0 To oPattern.NumParameters - 1
             If oPattern.ParameterEditable(i) Then
+                Dim anValues() As Integer = Nothing, asNames() As String = Nothing
                 lstName.Add(oPattern.ParameterName(i))
                 lstType.Add(oPattern.ParameterType(i))
                 lstDefault.Add(oPattern.ParameterFixedValue(i))
+                lstEnumCount.Add(If(oPattern.ParameterType(i) = enuParamType.enuParamTypeEnum, oPattern.ParameterDisplayEnum(i, anValues, asNames), 0))
+                lstEnumValues.Add(anValues)
+                lstEnumNames.Add(asNames)
             End If
         Next i
         lstName.Add("Pattern Power")
         lstType.Add(enuParamType.enuParamTypeInteger)
         lstDefault.Add(enuPatternPower.enuPatternPowerOff)
+        lstEnumCount.Add(0)
+        lstEnumValues.Add(Nothing)
+        lstEnumNames.Add(Nothing)
 
         asName = lstName.ToArray()
         anType = lstType.ToArray()
         afDefault = lstDefault.ToArray()
+        anEnumCount = lstEnumCount.ToArray()
+        anEnumValues = lstEnumValues.ToArray()
+        asEnumNames = lstEnumNames.ToArray()
         Return asName.Length
     End Function
 

@@ -20,6 +20,7 @@ Public Class CPatternFibonacci
                              New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger}, _
                              New Single() {3, 4, 5, 5, 3, 0.1, 3, enuRatio.All, 5, 100})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, False, True, True, True, True}
+        InitializeParameterEnum(7, GetType(enuRatio))
         InitializeSystemMeasurements(4, New String() {"Ratio", "Length", "Confirmation Bars", "Fibonacci Level"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
     End Sub

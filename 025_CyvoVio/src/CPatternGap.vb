@@ -11,6 +11,7 @@ Public Class CPatternGap
                              New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
                              New Single() {3, 3, 5, 1, 2, 20, 1, 3, enuGapType.All, 5, 100})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True}
+        InitializeParameterEnum(8, GetType(enuGapType))
         InitializeSystemMeasurements(3, New String() {"Gap Type", "Gap Percent", "Bars Since Reversal"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
     End Sub

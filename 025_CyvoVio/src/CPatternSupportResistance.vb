@@ -16,6 +16,9 @@ Public Class CPatternSupportResistance
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum}, _
                              New Single() {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreakOrBounce, 0.9, 10, 250, 5, 1, 0, 1, modCommonPattern.enuPatterns.enuPatternsFormedAndFormingOnly})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(CTrendline.enuPivotTerms))
+        InitializeParameterEnum(1, GetType(CTrendline.enuExtendStop))
+        InitializeParameterEnum(9, GetType(modCommonPattern.enuPatterns))
         InitializeSystemMeasurements(4, New String() {"Pivot Term", "Break Type", "Number of Pivots", "Length"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
     End Sub

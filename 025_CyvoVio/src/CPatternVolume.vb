@@ -15,6 +15,7 @@ Public Class CPatternVolume
                              New enuParamType() {enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
                              New Single() {5, 3, 1, 20, 1, 3, enuVolumeType.All, 1.5, 10})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True}
+        InitializeParameterEnum(6, GetType(enuVolumeType))
         InitializeSystemMeasurements(3, New String() {"Volume Type", "Bars Since Reversal", "Volume Ratio"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
     End Sub

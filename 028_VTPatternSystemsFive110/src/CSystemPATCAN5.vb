@@ -19,6 +19,9 @@ Public Class CSystemPATCAN5
         InitializeDescription("Candle Pattern 5", "PATCAN5", "Long at the close of the bar that completes a bullish candle pattern, short at a bearish one, for one candle pattern or all (pattern code 0) of at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
     End Sub
 

@@ -21,8 +21,9 @@ Public Class CSystemPATCHN3
         moPattern = New CPatternChannels
         InitializeDescription("Channel Pattern 3", "PATCHN3", "Long when price leaves a channel upward, short when it leaves one downward, with the settings of the channel pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
     End Sub
 

@@ -22,6 +22,9 @@ Public Class CSystemPATCON5
         InitializeDescription("Consolidation Pattern 5", "PATCON5", "Long when price leaves a consolidation upward, short when it leaves one downward, for one pattern code or all (0), the chosen terms and at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(5, New String() {"Pattern Code", "Short Term", "Medium Term", "Long Term", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger}, New Single() {0, 1, 1, 1, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(3, New String() {"Bearish", "Bullish", "Trend Line"})
     End Sub
 

@@ -20,8 +20,9 @@ Public Class CSystemPATCUP3
         moPattern = New CPatternCupHandle
         InitializeDescription("Cup and Handle Pattern 3", "PATCUP3", "Long when price breaks out of a cup and handle, with the settings of the cup and handle pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(1, New String() {"Cup and Handle"})
     End Sub
 

@@ -23,6 +23,9 @@ Public Class CSystemPATFIB5
         InitializeDescription("Fibonacci Retracement Pattern 5", "PATFIB5", "Long when a close confirms a bullish Fibonacci retracement, short at a bearish one, for one retracement code or all (0), the chosen swing terms and at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(5, New String() {"Pattern Code", "Short Term", "Medium Term", "Long Term", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger}, New Single() {0, 1, 1, 1, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
     End Sub
 

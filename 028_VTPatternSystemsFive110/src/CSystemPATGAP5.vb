@@ -21,6 +21,9 @@ Public Class CSystemPATGAP5
         InitializeDescription("Gap Pattern 5", "PATGAP5", "Long at the close of the bar that completes a bullish gap, short at a bearish one, for one gap type or all (pattern code 0) of at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
     End Sub
 

@@ -17,8 +17,9 @@ Public Class CSystemPATHNS3
         moPattern = New CPatternHeadShoulders
         InitializeDescription("Head and Shoulders Pattern 3", "PATHNS3", "Long when price crosses the neckline of an inverse head and shoulders, short at a head and shoulders top, with the settings of the pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(3, New String() {"Pattern", "Bullish Neckline", "Bearish Neckline"})
     End Sub
 

@@ -21,6 +21,9 @@ Public Class CSystemPATSCL5
         InitializeDescription("Scallop Pattern 5", "PATSCL5", "Long when price breaks above the lip of an ascending scallop, short below that of a descending one, for one scallop code or all (0) of at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(2, New String() {"Bearish", "Bullish"})
     End Sub
 

@@ -20,8 +20,9 @@ Public Class CSystemPATTBM3
         moPattern = New CPatternTopBottom
         InitializeDescription("Tops and Bottoms Pattern 3", "PATTBM3", "Long when price confirms a double or triple bottom, short when it confirms a double or triple top, with the settings of the top/bottom pattern and a minimum pattern power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
-        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing
-        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault), asName, anType, afDefault)
+        Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afDefault() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
+        InitializeParameters(PatternSystemParameters(moPattern, asName, anType, afDefault, anEnumCount, anEnumValues, asEnumNames), asName, anType, afDefault)
+        InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, Nothing, anEnumCount, anEnumValues, asEnumNames)
         InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
     End Sub
 

@@ -21,6 +21,9 @@ Public Class CSystemPATTBM5
         InitializeDescription("Tops and Bottoms Pattern 5", "PATTBM5", "Long when price confirms a double or triple bottom, short when it confirms a double or triple top, for one top/bottom code or all (0) of at least the given power.")
         InitializeSystem(enuSystemClass.enuSystemClassPattern)
         InitializeParameters(2, New String() {"Pattern Code", "Pattern Power"}, New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger}, New Single() {0, enuPatternPower.enuPatternPowerOff})
+        Dim lstCodes As New List(Of String)(moPattern.GetAllPatternCodes())
+        lstCodes.Insert(0, "All")
+        InitializeParameterEnum(0, Enumerable.Range(0, lstCodes.Count).ToArray(), lstCodes.ToArray())
         InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
     End Sub
 

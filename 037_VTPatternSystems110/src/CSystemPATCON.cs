@@ -27,8 +27,9 @@ namespace VTPatternSystems110
             moPattern = new CPatternConsolidations();
             InitializeDescription("Consolidation Pattern", "PATCON", "Long when price breaks a consolidation upward, short when it breaks one downward, with the settings of the consolidation pattern and a minimum pattern power.");
             InitializeSystem(enuSystemClass.enuSystemClassPattern);
-            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null;
-            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault), asName, anType, afDefault);
+            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null; int[] anEnumCount = null; int[][] anEnumValues = null; string[][] asEnumNames = null;
+            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault, ref anEnumCount, ref anEnumValues, ref asEnumNames), asName, anType, afDefault);
+            InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, null, anEnumCount, anEnumValues, asEnumNames);
             InitializeDisplaySettings(3, new string[] { "Low Line", "High Line", "Anchor Line" });
             InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(i => moPattern.get_MeasurementName(i)).ToArray());
         }

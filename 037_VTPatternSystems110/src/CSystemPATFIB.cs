@@ -28,8 +28,9 @@ namespace VTPatternSystems110
             moPattern = new CPatternFibonacci();
             InitializeDescription("Fibonacci Retracement Pattern", "PATFIB", "Long when a close confirms a bullish Fibonacci retracement, short at a bearish one, with the settings of the retracement pattern and a minimum pattern power.");
             InitializeSystem(enuSystemClass.enuSystemClassPattern);
-            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null;
-            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault), asName, anType, afDefault);
+            string[] asName = null; enuParamType[] anType = null; float[] afDefault = null; int[] anEnumCount = null; int[][] anEnumValues = null; string[][] asEnumNames = null;
+            InitializeParameters(modPatternSystemUtils.PatternSystemParameters(moPattern, ref asName, ref anType, ref afDefault, ref anEnumCount, ref anEnumValues, ref asEnumNames), asName, anType, afDefault);
+            InitializeParameterDisplaySettings(mafMinDisplayValue, mafMaxDisplayValue, null, anEnumCount, anEnumValues, asEnumNames);
             InitializeDisplaySettings(2, new string[] { "Bearish", "Bullish" });
             InitializeSystemMeasurements(moPattern.NumMeasurements, Enumerable.Range(0, moPattern.NumMeasurements).Select(i => moPattern.get_MeasurementName(i)).ToArray());
         }

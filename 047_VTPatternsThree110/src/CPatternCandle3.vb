@@ -11,6 +11,7 @@ Public Class CPatternCandle3
                              New enuParamType() {enuParamType.enuParamTypeEnum}, _
                              New Single() {enuCandle.All})
         mabParmIsEditable = New Boolean() {True}
+        InitializeParameterEnum(0, GetType(enuCandle))
         InitializeSystemMeasurements(4, New String() {"Candle Pattern", "Candle Class", "Shadow Ranks", "Bar Increment"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

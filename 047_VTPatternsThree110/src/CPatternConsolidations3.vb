@@ -16,6 +16,7 @@ Public Class CPatternConsolidations3
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat}, _
                              New Single() {enuConsolidationType.All, 3, 10, 250, 1})
         mabParmIsEditable = New Boolean() {True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(enuConsolidationType))
         InitializeSystemMeasurements(6, New String() {"Length", "Support Position", "Resistance Position", "Lower Slope", "Higher Slope", "Average Slope"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

@@ -17,6 +17,7 @@ Public Class CPatternFibonacci3
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
                              New Single() {enuRatio.All, 10, 100, 2, 3, 4})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(enuRatio))
         InitializeSystemMeasurements(4, New String() {"Length", "Pivot Position", "Height", "Ratio"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

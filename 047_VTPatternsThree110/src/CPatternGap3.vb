@@ -17,6 +17,7 @@ Public Class CPatternGap3
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
                              New Single() {enuGapType.All, 5, 2, 5, 1, 2, 20, 5, 100})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(enuGapType))
         InitializeSystemMeasurements(3, New String() {"Gap Type", "Gap Percent", "MACD Histogram"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

@@ -11,6 +11,7 @@ Public Class CPatternVolume3
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat}, _
                              New Single() {enuVolumeType.All, 10, 3, 1, 20, 1.5, 10})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(enuVolumeType))
         InitializeSystemMeasurements(3, New String() {"Volume Type", "MACD Histogram", "Volume Ratio"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

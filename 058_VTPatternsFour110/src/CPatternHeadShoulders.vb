@@ -15,6 +15,7 @@ Public Class CPatternHeadShoulders
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
                              New Single() {7, 25, 2, 3, 3, 14, 1})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, New Integer() {1, 2, 3, 4, 5, 6, 7}, New String() {"Vertical", "Equal Height", "Vertical and Equal Height", "Equal Proportion", "Vertical and Equal Proportion", "Equal Height and Equal Proportion", "All"})
         InitializeSystemMeasurements(2, New String() {"Pivot Sense", "Length"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

@@ -19,6 +19,7 @@ Public Class CPatternTopBottom
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean}, _
                              New Single() {7, 33, 10, 5, 2, 14, 1})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, New Integer() {1, 2, 3, 4, 5, 6, 7}, New String() {"Double Bottom", "Triple Top", "Double Bottom and Triple Top", "Double Top", "Double Bottom and Double Top", "Triple Top and Double Top", "All"})
         InitializeSystemMeasurements(2, New String() {"Pivot Sense", "Length"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
         CPRM3 = True

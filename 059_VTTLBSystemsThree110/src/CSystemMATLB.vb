@@ -62,7 +62,7 @@ Public Class CSystemMATLB
   ''' </summary>
   Public Sub New()
     Dim tSysParms As structParms, tSysLines As structLines
-    Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing, afMin() As Single = Nothing, afMax() As Single = Nothing
+    Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing, afMin() As Single = Nothing, afMax() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
 
     PrepTALNERIAParms(mfCENTER_VALUE, mfLOWEST_VALUE, mfHIGHEST_VALUE, mfINCREMENT_VALUE, mfSHORT_ABOVE, mfLONG_BELOW, mnNumSystemParms, mnNumSystemLines, tSysParms, tSysLines)
     mnSystemParms = moInd.NumParameters + moTrendlines.NumUserParms
@@ -70,8 +70,8 @@ Public Class CSystemMATLB
 
     InitializeDescription("Moving Average Trendline Break", "MATLB", "Trendline breaks of the moving average: buys when it breaks up through a falling trendline drawn through its pivots, sells when it breaks down through a rising one; the breaks are filtered by its slope past Short Above and Long Below.")
     InitializeSystem(enuSystemClass.enuSystemClassPattern)
-    InitializeParameters(LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax), asName, anType, afValue)
-    InitializeParameterDisplaySettings(afMin, afMax)
+    InitializeParameters(LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax, anEnumCount, anEnumValues, asEnumNames), asName, anType, afValue)
+    InitializeParameterDisplaySettings(afMin, afMax, Nothing, anEnumCount, anEnumValues, asEnumNames)
     ' The average type comes last, after the system's own levels.
     InitializeParameters(mnNumParameters, "Moving Average Type", enuParamType.enuParamTypeInteger, enuMAType.enuSimple)
     InitializeParameterDisplaySettings(mnNumParameters - 1, enuMAType.enuExponential, enuMAType.enuZeroLagExponential)

@@ -2014,6 +2014,8 @@ SKIP_SAVE:
             For x = 0 To matPatternInfo.Length - 1
                 If CType(matPatternInfo(x).Pattern, CPlottableBase).Name Is CType(oPattern, CPlottableBase).Name Then Exit For
             Next x
+            ' A pattern that is not registered (its library is not licensed) has no strengths.
+            If x = matPatternInfo.Length Then Return
 
             ' Compute the final strength of each pattern.
             For y = 0 To atResults.Length - 1

@@ -37,7 +37,7 @@ Public Class CSystemRSITLB
 	''' </summary>
 	Public Sub New()
 		Dim tSysParms As structParms, tSysLines As structLines
-		Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing, afMin() As Single = Nothing, afMax() As Single = Nothing
+		Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing, afMin() As Single = Nothing, afMax() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
 
 		moInd = New CRelStrengthIndex
 		moTrendlines = New CPatternTrendlines
@@ -47,8 +47,8 @@ Public Class CSystemRSITLB
 
 		InitializeDescription("RSI Trendline Break", "RSITLB", "Trendline breaks of the RSI: buys when it breaks up through a falling trendline drawn through its pivots, sells when it breaks down through a rising one; the breaks are filtered by Short Above and Long Below.")
 		InitializeSystem(enuSystemClass.enuSystemClassPattern)
-		InitializeParameters(LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax), asName, anType, afValue)
-		InitializeParameterDisplaySettings(afMin, afMax)
+		InitializeParameters(LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax, anEnumCount, anEnumValues, asEnumNames), asName, anType, afValue)
+		InitializeParameterDisplaySettings(afMin, afMax, Nothing, anEnumCount, anEnumValues, asEnumNames)
 		Dim asLineName(mnSystemLines + mnNumSystemLines - 1) As String, aoLineColor(mnSystemLines + mnNumSystemLines - 1) As System.Drawing.Color, anLineStyle(mnSystemLines + mnNumSystemLines - 1) As enuLineStyle
 		LoadLines(moInd, moTrendlines, asLineName.Length, asLineName, aoLineColor, anLineStyle, tSysLines)
 		InitializeDisplaySettings(asLineName.Length, asLineName, aoLineColor, anLineStyle, Nothing)

@@ -18,6 +18,10 @@ Public Class CPatternTrendlines
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeEnum}, _
                              New Single() {CTrendline.enuPivotTerms.nAll, CTrendline.enuExtendStop.StopAtBreakOrBounce, 3, 10, 250, 2, 100, 0, 100000, enuMethod.enuMethodSearchForLines, 0, 1, 1, 0.9, enuPatterns.enuPatternsFormedAndFormingOnly})
         mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True, True, True, True, True, True, True}
+        InitializeParameterEnum(0, GetType(CTrendline.enuPivotTerms))
+        InitializeParameterEnum(1, GetType(CTrendline.enuExtendStop))
+        InitializeParameterEnum(9, GetType(enuMethod))
+        InitializeParameterEnum(14, GetType(enuPatterns))
         InitializeSystemMeasurements(6, New String() {"Pivot Term", "Break Type", "Slope", "Length", "Correlation Coefficient", "Number of Pivots"})
         InitializeDefaultStrengthSettings(New Integer() {5, 5, 5, 5, 5}, New Single() {0, 2, 4, 6, 8})
     End Sub

@@ -29,7 +29,7 @@ Public Class CSystemNSP31
     Dim tSysParms As modTALNERIASystemUtils.structParms
     Dim tSysLines As modTALNERIASystemUtils.structLines
     Dim asName() As String = Nothing, anType() As enuParamType = Nothing, afValue() As Single = Nothing
-    Dim afMin() As Single = Nothing, afMax() As Single = Nothing
+    Dim afMin() As Single = Nothing, afMax() As Single = Nothing, anEnumCount() As Integer = Nothing, anEnumValues()() As Integer = Nothing, asEnumNames()() As String = Nothing
 
     moInd = New VTIndi110.CCCI
     moTrendlines = New CPatternTrendlines
@@ -39,8 +39,8 @@ Public Class CSystemNSP31
 
     InitializeDescription("NSP-31", "NSP31", "Trendline breaks of the CCI: buys when the CCI breaks up through a falling trendline below Long Below, sells when it breaks down through a rising one above Short Above.")
     InitializeSystem(enuSystemClass.enuSystemClassPattern)
-    InitializeParameters(modTALNERIASystemUtils.LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax), asName, anType, afValue)
-    InitializeParameterDisplaySettings(afMin, afMax)
+    InitializeParameters(modTALNERIASystemUtils.LoadParms(moInd, moTrendlines, tSysParms, asName, anType, afValue, afMin, afMax, anEnumCount, anEnumValues, asEnumNames), asName, anType, afValue)
+    InitializeParameterDisplaySettings(afMin, afMax, Nothing, anEnumCount, anEnumValues, asEnumNames)
     Dim asLineName(mnSystemLines + mnNumSystemLines - 1) As String, aoLineColor(mnSystemLines + mnNumSystemLines - 1) As System.Drawing.Color, anLineStyle(mnSystemLines + mnNumSystemLines - 1) As enuLineStyle
     modTALNERIASystemUtils.LoadLines(moInd, moTrendlines, asLineName.Length, asLineName, aoLineColor, anLineStyle, tSysLines)
     InitializeDisplaySettings(asLineName.Length, asLineName, aoLineColor, anLineStyle, Nothing)

@@ -565,7 +565,7 @@ Public Module modTALNERIASystemUtils
 
     ''' <summary>
     ''' Lists a system's parameters in the order WriteParametersBack reads them: the indicator's,
-    ''' the trendlines' editable ones, then tSysParms. Returns their count.
+    ''' the trendlines' editable ones (with their enum choices), then tSysParms. Returns their count.
     ''' </summary>
     Public Function LoadParms(ByVal oInd As CIndicatorBase, _
                               ByVal oTrendlines As CPatternTrendlines, _
@@ -574,7 +574,10 @@ Public Module modTALNERIASystemUtils
                               ByRef anParmType() As enuParamType, _
                               ByRef afParmValue() As Single, _
                               ByRef afDisplayMin() As Single, _
-                              ByRef afDisplayMax() As Single) As Integer
+                              ByRef afDisplayMax() As Single, _
+                              ByRef anEnumCount() As Integer, _
+                              ByRef anEnumValues()() As Integer, _
+                              ByRef asEnumNames()() As String) As Integer
 
 
         Dim i As Integer
@@ -586,6 +589,9 @@ Public Module modTALNERIASystemUtils
         ReDim afParmValue(nNumParms - 1)
         ReDim afDisplayMin(nNumParms - 1)
         ReDim afDisplayMax(nNumParms - 1)
+        ReDim anEnumCount(nNumParms - 1)
+        ReDim anEnumValues(nNumParms - 1)
+        ReDim asEnumNames(nNumParms - 1)
 
         j = 0
 
@@ -595,6 +601,7 @@ Public Module modTALNERIASystemUtils
             afParmValue(j) = oInd.ParameterFixedValue(i)
             afDisplayMin(j) = oInd.ParameterDisplayMin(i)
             afDisplayMax(j) = oInd.ParameterDisplayMax(i)
+            If anParmType(j) = enuParamType.enuParamTypeEnum Then anEnumCount(j) = oInd.ParameterDisplayEnum(i, anEnumValues(j), asEnumNames(j))
             j = j + 1
         Next
 
@@ -605,6 +612,7 @@ Public Module modTALNERIASystemUtils
                 afParmValue(j) = oTrendlines.ParameterFixedValue(i)
                 afDisplayMin(j) = oTrendlines.ParameterDisplayMin(i)
                 afDisplayMax(j) = oTrendlines.ParameterDisplayMax(i)
+                If anParmType(j) = enuParamType.enuParamTypeEnum Then anEnumCount(j) = oTrendlines.ParameterDisplayEnum(i, anEnumValues(j), asEnumNames(j))
                 j = j + 1
             End If
         Next

@@ -332,6 +332,9 @@ Public Class CSystemPATDM
         InitializeParameters(8, New String() {"Pattern Types", "W Sense", "Symmetry Percent", "Anchor Percent", "Pivot Sense", "Width", "Peak Cross", "Pattern Power"}, _
                              New enuParamType() {enuParamType.enuParamTypeEnum, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeFloat, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeInteger, enuParamType.enuParamTypeBoolean, enuParamType.enuParamTypeInteger}, _
                              New Single() {7, 33, 10, 5, 2, 14, 1, enuPatternPower.enuPatternPowerOff})
+        Dim anTypes() As Integer = Nothing, asTypes() As String = Nothing
+        moPattern.ParameterDisplayEnum(0, anTypes, asTypes)
+        InitializeParameterEnum(0, anTypes, asTypes)
         InitializeDisplaySettings(3, New String() {"Pattern", "Bullish", "Bearish"})
     End Sub
 
