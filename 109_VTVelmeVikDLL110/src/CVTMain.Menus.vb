@@ -597,6 +597,7 @@ Partial Public Class CVTMain
         If MsgBox(TL("Delete the profile %1?", IO.Path.GetFileNameWithoutExtension(sPath)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
         IO.File.Delete(sPath)
         moUI.InitializeProfileList()
+        moUI.UpdateRecentFileList(goProfile.ProfileDatabase)
     End Sub
 
     Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
@@ -1298,19 +1299,51 @@ Partial Public Class CVTMain
         If ShowDialogForm(oForm) = DialogResult.OK Then VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
     End Sub
 
+    ''' <summary>
+    ''' The groups' location is how the world lays the groups out (placed by itself or in so many
+    ''' rows or columns, their spacing and radius), as Map Options sets it. Backup keeps it in the
+    ''' profile; Restore brings the backup back and Reset the layout of a new installation, and the
+    ''' world is laid out again.
+    ''' </summary>
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        ' The groups' places (the focus list's order) are saved under another name.
-        goProfileIni.SaveData("GroupsLocation", "Backup", goProfileIni.LoadData("GroupsLocation", "Current", ""))
+        With modMain.goUserInterface
+            goProfileIni.SaveData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement))
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            goProfileIni.SaveData("GroupsLocation", "MaxRadius", .MaxRadius)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
     End Sub
 
     Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", goProfileIni.LoadData("GroupsLocation", "Backup", ""))
-        RefreshFocusList()
+        With modMain.goUserInterface
+            .SectorPlacement = CType(goProfileIni.LoadData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement)), enuSectorPlacement)
+            .SectorMaxRows = goProfileIni.LoadData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            .SectorMaxCols = goProfileIni.LoadData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            .MaxRadius = goProfileIni.LoadData("GroupsLocation", "MaxRadius", .MaxRadius)
+            .GroupSpacingX = goProfileIni.LoadData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            .GroupSpacingY = goProfileIni.LoadData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
+        LayOutGroups()
     End Sub
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", "")
-        RefreshFocusList()
+        Dim oNew As IVTUserInterface = New CWorld(Nothing, Nothing)
+        With modMain.goUserInterface
+            .SectorPlacement = oNew.SectorPlacement
+            .SectorMaxRows = oNew.SectorMaxRows
+            .SectorMaxCols = oNew.SectorMaxCols
+            .MaxRadius = oNew.MaxRadius
+            .GroupSpacingX = oNew.GroupSpacingX
+            .GroupSpacingY = oNew.GroupSpacingY
+        End With
+        LayOutGroups()
+    End Sub
+
+    Private Sub LayOutGroups()
+        modMain.goUserInterface.SaveUserPreferences()
+        goWorld.UpdateWorld(True)
     End Sub
 
     Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick

@@ -58,9 +58,12 @@ Public Class MenuTestsFileHelpTest
         Converted().mnuFileOpenProfileClick("Default")
         Assert.Equal("Default", modUtilityMain.goProfile.Name)
 
-        ' Delete: the other profile, once the question is answered Yes.
+        ' Delete: the other profile, once the question is answered Yes; it leaves the recent files.
+        Dim oRecent As Func(Of Boolean) = Function() oMain.mnuFile.DropDownItems.Cast(Of ToolStripItem)().Any(Function(o) o.Text.EndsWith("Copy.vtp"))
+        Assert.True(oRecent())
         Answer("Yes", Sub() Converted().mnuFileDeleteClick(sCopy))
         Assert.False(File.Exists(sCopy), LoggedErrors())
+        Assert.False(oRecent())
 
         ' Import browse: the symbols of a text file join the focus list (the column chosen).
         Dim sList As String = Path.Combine(msDir, "Data", "List.csv")
