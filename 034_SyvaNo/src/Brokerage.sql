@@ -1,11 +1,18 @@
 -- Brokerage\Brokerage.otd, the brokerage database (CDBUtils.BrokerageDBPath) in its plainest
 -- working form: the tables of the account, order, position, confirmation and notification
 -- storage (CAccountDatabase, COrderDatabase, CPositionDatabase, CConfirmationData,
--- CNotificationData, COrderNotificationData), empty. A Jet database, kept as the Jet stand-in's
--- SQLite file; the build writes it into the program's Brokerage folder.
+-- CNotificationData, COrderNotificationData), empty but for the paper broker's default account. A
+-- Jet database, kept as the Jet stand-in's SQLite file; the build writes it into the program's
+-- Brokerage folder.
 BEGIN;
 
 CREATE TABLE [Accounts] ([Brokerage] TEXT(255) COLLATE NOCASE, [AccountName] TEXT(255) COLLATE NOCASE, [AccountData] LONGBLOB);
+-- The paper broker's default account, which a first start trades in (the trade throttle sizes its
+-- trades on its equity): CAccount.ToBinary's fields in order - name "Paper Account", number "1",
+-- empty bank, branch and customer, a cash account (1), the default (True), zero commissions,
+-- cash 100,000, buying power 200,000 (margin 0.5), equity 100,000, paper tax type (3) and the
+-- opening balance's deposit of 100,000 on 2023-01-02.
+INSERT INTO [Accounts] VALUES ('Paper', 'Paper Account', X'0D5061706572204163636F756E74013100000001000100000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000000006AF84000000000006A084100000000006AF8400000000000000000000000000000000000000000000000000000000000000000000000000000E03F0000000000000000000000000000000000000000000000000000000000000000000000000000000000000000006AF8400000000003000000000000010000000000000000F0E540010000000000006AF8400F4F70656E696E672062616C616E6365');
 
 CREATE TABLE [OpenOrders] ([Brokerage] TEXT(255) COLLATE NOCASE, [OrderNumber] TEXT(255) COLLATE NOCASE,
     [AccountName] TEXT(255) COLLATE NOCASE, [OrderData] LONGBLOB);

@@ -10,6 +10,7 @@ Partial Public Class CTradePlanManager
     Private Const TEMPLATE_TABLE As String = "TemplateData"
     Private Const INI_SECTION As String = "TradePlans"
     Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultPlan"
+    Private Const DEFAULT_TEMPLATE As String = "Default"
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
 
@@ -45,6 +46,9 @@ Partial Public Class CTradePlanManager
         Dim oReader As BinaryReader
         Dim oTemplate As ITradePlanTemplate
         mcolTemplates.Clear()
+        ' A first start (no templates' folder yet) makes the default template that the throttle,
+        ' the strategies' trade plan blocks and Quick Trade fall back on: one entry at market.
+        If Not Directory.Exists(TemplateFolder()) AndAlso NewTemplate(DEFAULT_TEMPLATE, "") Then SetDefaultTemplate(DEFAULT_TEMPLATE)
         If Not Directory.Exists(TemplateFolder()) Then Exit Sub
         For Each sFile As String In Directory.GetFiles(TemplateFolder(), "*.ott")
             oDB = modUtility.goDBEngine().OpenDatabase(sFile)
@@ -639,16 +643,22 @@ Partial Public Class CTradePlanManager
     Public Sub CreateSpreadPlan(ByVal oTradePlan As ITradePlan, ByVal bTemplateStyle As Boolean) Implements ITradePlanManager.CreateSpreadPlan
     End Sub
     ''' <summary>
-    ''' The program's one trade throttle (the "Throttle" PrivoTra method that 084 loaded), shared by
-    ''' every manager: the menu shows it through the engine's default manager, and the throttle and
-    ''' the modes refresh and close it through the current broker's.
+    ''' The program's one trade throttle (the "Throttle" PrivoTra method that 084 loaded, or the
+    ''' PrivoTra method the profile chose), shared by every manager: the menu shows it through the
+    ''' engine's default manager, and the throttle and the modes refresh and close it through the
+    ''' current broker's.
     ''' </summary>
     Private Shared moThrottle As CPrivoTraMethodBase
 
-    ''' <summary>Creates the throttle unless it is open (bReopen closes it first), and shows its window from dStartDate.</summary>
+    ''' <summary>
+    ''' Creates the throttle unless it is open (bReopen, or another method open, closes it first),
+    ''' and shows its window from dStartDate: the base throttle, else the profile's PrivoTra
+    ''' method ([PrivoTra] CurrentMethod); a method 084 did not load (its licence) shows nothing.
+    ''' </summary>
     Public Sub ShowTradeThrottle(ByVal dStartDate As Date, ByVal bBaseThrottle As Boolean, ByVal bReopen As Boolean) Implements ITradePlanManager.ShowTradeThrottle
-        If bReopen Then CloseTradeThrottle(False)
-        If moThrottle Is Nothing Then moThrottle = VTVotingEngine110.CVotingEngineLib.CreatePrivoTraMethodObject(CStr(VTVotingEngine110.modSDK.gcolAllPrivoTraMethods("Throttle")))
+        Dim sMethod As String = If(bBaseThrottle, "Throttle", CStr(goProfileIni.LoadData("PrivoTra", "CurrentMethod", "Mean Strength")))
+        If bReopen OrElse (moThrottle IsNot Nothing AndAlso moThrottle.Name <> sMethod) Then CloseTradeThrottle(False)
+        If moThrottle Is Nothing Then moThrottle = VTVotingEngine110.CVotingEngineLib.CreatePrivoTraMethodObject(CStr(VTVotingEngine110.modSDK.gcolAllPrivoTraMethods(sMethod)))
         If moThrottle Is Nothing Then Exit Sub
         moThrottle.Initialize(moOTUtility, If(moDataManager, goBrokerManager.DataManager), dStartDate, bBaseThrottle)
     End Sub

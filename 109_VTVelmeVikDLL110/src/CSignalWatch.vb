@@ -690,9 +690,11 @@ Public Class CSignalWatch
 
     Public Sub GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As ZenveLor.enuSignals, ByRef anPatternsLong() As ZenveLor.enuPatternDirection, ByRef asStrategiesLong() As String, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As ZenveLor.enuSignals, ByRef anPatternsShort() As ZenveLor.enuPatternDirection, ByRef asStrategiesShort() As String, ByRef bUseSecondList As Boolean) Implements IOTSignalWatch.GetCurrentSignalsAndPatterns
         ' The focus list's symbols with a long or short signal of the best strategy in the main
-        ' timeframe (the strategy's focus list table).
+        ' timeframe (the strategy's focus list table; with no best strategy, the one the analysis
+        ' writes for all strategies).
         Dim colLong As New List(Of tSymbol), colShort As New List(Of tSymbol)
-        Dim colSignals As Dictionary(Of String, Integer) = CType(goWorld, CWorld).StrategySignals(goVote.BestStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        Dim sStrategy As String = If(Len(goVote.BestStrategy) > 0, goVote.BestStrategy, "All Strategies")
+        Dim colSignals As Dictionary(Of String, Integer) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
         Dim atAll() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atAll) - 1
             Dim nSignal As Integer
@@ -702,8 +704,8 @@ Public Class CSignalWatch
         atSymbolsLong = colLong.ToArray() : atSymbolsShort = colShort.ToArray()
         ReDim anSignalsLong(colLong.Count - 1) : ReDim anPatternsLong(colLong.Count - 1) : ReDim asStrategiesLong(colLong.Count - 1)
         ReDim anSignalsShort(colShort.Count - 1) : ReDim anPatternsShort(colShort.Count - 1) : ReDim asStrategiesShort(colShort.Count - 1)
-        For nIndex As Integer = 0 To colLong.Count - 1 : anSignalsLong(nIndex) = enuSignals.enuSignalsLong : asStrategiesLong(nIndex) = goVote.BestStrategy : Next
-        For nIndex As Integer = 0 To colShort.Count - 1 : anSignalsShort(nIndex) = enuSignals.enuSignalsShort : asStrategiesShort(nIndex) = goVote.BestStrategy : Next
+        For nIndex As Integer = 0 To colLong.Count - 1 : anSignalsLong(nIndex) = enuSignals.enuSignalsLong : asStrategiesLong(nIndex) = sStrategy : Next
+        For nIndex As Integer = 0 To colShort.Count - 1 : anSignalsShort(nIndex) = enuSignals.enuSignalsShort : asStrategiesShort(nIndex) = sStrategy : Next
         bUseSecondList = False
     End Sub
 

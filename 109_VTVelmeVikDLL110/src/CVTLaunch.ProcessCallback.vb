@@ -703,8 +703,12 @@ Partial Public Class CVTLaunch
         If Not moMain Is Nothing Then moMain.UI.UpdateTradeViewUI()
     End Sub
 
+    ''' <summary>The PrivoTra methods the loader listed, kept for the main window (the loader lists them before it exists).</summary>
+    Private masPrivoTraMethods() As String
+
     Public Sub UpdatePrivoTraUI(ByRef asPrivoTraMethods() As String) Implements IOTProcessCallback.UpdatePrivoTraUI
-        If Not moMain Is Nothing Then moMain.UI.UpdatePrivoTraUI(asPrivoTraMethods)
+        masPrivoTraMethods = asPrivoTraMethods
+        If Not moMain Is Nothing Then moMain.UI.UpdatePrivoTraUI(asPrivoTraMethods) : moMain.UI.SelectPrivoTraForProfile()
     End Sub
 
     ''' <summary>The signal watch's automatic mode ended (its timer's window closed).</summary>

@@ -95,6 +95,7 @@ Partial Public Class CVTLaunch
             If Not StartLibraries() Then Return False
 
             moMain = New CVTMain(Me, oUI)
+            If Not masPrivoTraMethods Is Nothing Then UpdatePrivoTraUI(masPrivoTraMethods)
             ' From here the window's menus, timers and events reach the object.
             oLib.Init(moMain)
             If Not moMain.Start() Then Return False

@@ -580,8 +580,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuViewPrivoTraMethodClick() Implements IVTMDIMain.mnuViewPrivoTraMethodClick
-        ' The PrivoTra method chosen on the toolbar (the profile's settings) is run again.
-        goBrokerManager.GlobalTradePlanManager.RefreshTradeThrottle(True)
+        ' The PrivoTra method chosen on the toolbar (the profile's settings) is shown.
+        goBrokerManager.GlobalTradePlanManager.ShowTradeThrottle(Today, False, False)
     End Sub
 
     Public Sub mnuViewPrivoTraClick() Implements IVTMDIMain.mnuViewPrivoTraClick
