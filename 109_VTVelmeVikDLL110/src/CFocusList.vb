@@ -121,6 +121,11 @@ Friend Class CFocusList
         CType(moMain, IVTMDIMain).ReplaceChart(CStr(moGrid.Rows(e.RowIndex).Cells("Symbol").Value), True, False)
     End Sub
 
+    ''' <summary>The right button below the list's rows is on the main window's own surface (the chart book's menu).</summary>
+    Private Sub moGrid_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles moGrid.MouseUp
+        If e.Button = MouseButtons.Right AndAlso moGrid.HitTest(e.X, e.Y).Type = DataGridViewHitTestType.None Then CType(moMain, IVTMDIMain).FormMouseUp(CVTMain.MAIN_WINDOW, enuMouseButtons.enuRightButton, 0, e.X, e.Y)
+    End Sub
+
     ''' <summary>The right button: the columns' menu on a heading, the list's menu on a row (its group selected).</summary>
     Private Sub moGrid_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles moGrid.CellMouseClick, moGrid.ColumnHeaderMouseClick
         If e.Button <> MouseButtons.Right Then Exit Sub

@@ -369,22 +369,26 @@ Public Class CSignalWatch
         goGlobals.gdbProfile.Execute("SELECT * INTO [" & sTableName & "] FROM [FocusList] WHERE [NVIndustry] = '" & SQLFixup(sListName) & "' OR '" & SQLFixup(sListName) & "' = ''")
     End Sub
 
+    ''' <summary>A chart book page: a folder of ChartBooks\ holding its charts' list (Charts.txt).</summary>
+    Friend Shared Function PageFolder(ByVal sPageName As String) As String
+        Return IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+    End Function
+
     Public Function CreatePage(ByVal sPageName As String) As Boolean Implements IOTSignalWatch.CreatePage
-        ' A chart book page: a folder of ChartBooks\ holding its charts' list.
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If IO.Directory.Exists(sPage) Then Return False
         IO.Directory.CreateDirectory(sPage)
         Return True
     End Function
 
     Public Sub DeletePage(ByVal sPageName As String) Implements IOTSignalWatch.DeletePage
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If IO.Directory.Exists(sPage) Then IO.Directory.Delete(sPage, True)
     End Sub
 
     Public Function AddChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short, ByVal nChartWidth As Short, ByVal nChartHeight As Short, ByVal nNumBars As Integer) As Boolean Implements IOTSignalWatch.AddChart
         ' A chart of the symbol joins the page (and opens).
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If Not IO.Directory.Exists(sPage) Then Return False
         IO.File.AppendAllText(IO.Path.Combine(sPage, "Charts.txt"), sSymbol & "," & CInt(nPeriodicity) & "," & nCompression & "," & nNumBars & vbCrLf)
         Dim tSymbol As tSymbol

@@ -167,14 +167,14 @@ Partial Public Class CVTMain
         goBrokerManager.GameControl.StartGameSession(If(goGlobals.LabModeStartDate = Date.MinValue, Today, goGlobals.LabModeStartDate), 100000, 100, True)
     End Sub
 
-    ''' <summary>The chart book's page in use (the profile's, else the first page).</summary>
+    ''' <summary>The chart book's page in use (the profile's, else the first page), its folder made when it has none yet.</summary>
     Private Function CurrentPage() As String
         Dim sPage As String = goProfile.ChartBookPage
         If Len(sPage) = 0 Then
             sPage = TL("Page 1")
-            CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
             goProfile.ChartBookPage = sPage
         End If
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
         Return sPage
     End Function
 
@@ -1225,6 +1225,15 @@ Partial Public Class CVTMain
         End If
     End Sub
 
+    Private Sub PopupChartBook()
+        Dim oPopup As IVTMDIMainUIPopup = CType(moUI, IVTMDIMainUIPopup)
+        Dim bPage As Boolean = Directory.Exists(CSignalWatch.PageFolder(goProfile.ChartBookPage))
+        oPopup.mnuPopupChartBookRenameEnabled = bPage
+        oPopup.mnuPopupChartBookDeleteEnabled = bPage
+        oPopup.mnuPopupChartBookCopyLayoutEnabled = bPage
+        oPopup.PopupChartBookMenu()
+    End Sub
+
     Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
         If moActive Is Nothing Then Exit Sub
         Dim sPage As String = CurrentPage()
@@ -1232,8 +1241,11 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        ' The page goes; the book's first page left (none: a new one when next needed) is current.
         Dim sPage As String = CurrentPage()
-        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        goProfile.ChartBookPage = If(Directory.GetDirectories(CSignalWatch.PageFolder("")).Select(Function(s) IO.Path.GetFileName(s)).OrderBy(Function(s) s).FirstOrDefault(), "")
     End Sub
 
     Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
@@ -1243,19 +1255,21 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
-        ' The page's charts get the active chart's template.
-        If moActive Is Nothing Then Exit Sub
-        For Each oWindow As CChartWindow In mcolWindows.Values
-            oWindow.Chart.Template = moActive.Chart.Template
-            oWindow.Chart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+        ' A new page (layout) named by the user, with the current page's charts, becomes current.
+        Dim sPage As String = CurrentPage()
+        Dim sNew As String = InputBox(TL("Name of the new layout:"), TL("Copy to New Layout"), TL("%1 Copy", sPage))
+        If Len(Trim(sNew)) = 0 OrElse Not CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sNew) Then Exit Sub
+        For Each sFile As String In Directory.GetFiles(CSignalWatch.PageFolder(sPage))
+            File.Copy(sFile, IO.Path.Combine(CSignalWatch.PageFolder(sNew), IO.Path.GetFileName(sFile)))
         Next
+        goProfile.ChartBookPage = sNew
     End Sub
 
     Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
         Dim sPage As String = CurrentPage()
         Dim sNew As String = InputBox(TL("New name of the page %1:", sPage), TL("Rename Page"), sPage)
         If Len(Trim(sNew)) = 0 OrElse sNew = sPage Then Exit Sub
-        IO.Directory.Move(IO.Path.Combine(AppPath, "ChartBooks", sPage), IO.Path.Combine(AppPath, "ChartBooks", sNew))
+        IO.Directory.Move(CSignalWatch.PageFolder(sPage), CSignalWatch.PageFolder(sNew))
         goProfile.ChartBookPage = sNew
     End Sub
 

@@ -397,6 +397,9 @@ Partial Public Class CVTMain
     Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
         Dim oWindow As CChartWindow = WindowOf(nWindowID)
         If Not oWindow Is Nothing Then oWindow.MouseUp(nButton, nShift, fX, fY)
+        ' The right button on the main window's own surface, where the world showed its chart
+        ' book: the chart book's menu (what acts on a page only while the page exists).
+        If nWindowID = MAIN_WINDOW AndAlso nButton = enuMouseButtons.enuRightButton Then PopupChartBook()
     End Sub
 
     Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
