@@ -831,9 +831,9 @@ Public Class CMoneyZone
         Try
             rdp = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
             ' Data already loaded for this periodicity and compression is reused and reloaded only
-            ' when the caller asks for it. Otherwise it is loaded from the symbol's path and
-            ' index.
-            If rdp.DataLoadDonePC(mnPeriodicity, mnCompression) Then
+            ' when the caller asks for it. Otherwise it is requested from the symbol's data source,
+            ' as a chart requests it.
+            If rdp.DataLoadDonePC(mnPeriodicity, mnCompression) AndAlso rdp.InitialDataLoadedPC(mnPeriodicity, mnCompression) Then
                 '=== Already loaded, update if asked for
                 If (bReloadData = True) Then
                     rdp.ReloadData(False, False)
@@ -841,15 +841,15 @@ Public Class CMoneyZone
 
             Else
                 '=== Not loaded, do it
-                rdp.LoadData(oSymbol.PathName, oSymbol.PathIndex)
+                rdp.RequestAllMissingData(False, 0, True, True)
             End If
 
             '=== Restore the major data type to trading/index instead of market
             '=== when returning selected data
             goProcess.ProcessMajor = ""
 
-            ' The symbol object is needed only for its name and for the paths given to LoadData,
-            ' so it is released before the data is read.
+            ' The symbol object is needed only for its name, so it is released before the data is
+            ' read.
             oSymbol.Dispose()
 
             ' This is the data object for the current periodicity and compression. It may be
