@@ -182,6 +182,9 @@ Partial Public Class CVTLaunch
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
         goEasySetupManager.Load(AppPath & "EasySetups")
+        ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
+        goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
+        goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
