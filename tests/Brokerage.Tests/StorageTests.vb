@@ -30,7 +30,8 @@ Public Class StorageTests
 
         Assert.Equal("", ErrorLog())
         Assert.Equal(0, colOther.NumAccounts)
-        Assert.Equal(1, colAccounts.NumAccounts)
+        ' Beside the shipped database's default paper account.
+        Assert.Equal({"Growth", "Paper Account"}, colAccounts.Accounts.Select(Function(a) a.AccountName).OrderBy(Function(s) s).ToArray())
         Dim oRead As IAccount = colAccounts("Growth")
         Assert.Equal("G-1", oRead.AccountNumber)
         Assert.Equal(IAccount.enuTaxType.enuTaxDeferred, oRead.TaxType)

@@ -32,10 +32,16 @@ Public Class EngineStartTests
         ' The paper brokers of each mode are there; without a brokerage licence no live broker is.
         Assert.Equal({"Paper", "Paper-GameMode", "Simulation", "SimulationMode"},
                      oEngine.BrokerClients.Clients.Select(Function(c) c.Broker).OrderBy(Function(s) s, StringComparer.Ordinal).ToArray())
-        ' A new database has no broker chosen: the Paper broker is the default, connected, without accounts yet.
+        ' A new database has no broker chosen: the Paper broker is the default, connected, with the
+        ' shipped default account (100,000) that a first start trades in.
         Assert.Equal("Paper", oEngine.DefaultBroker.Broker)
         Assert.True(oEngine.DefaultBroker.Connected)
-        Assert.Equal(0, oEngine.DefaultBroker.AccountCollection.NumAccounts)
+        Assert.Equal(1, oEngine.DefaultBroker.AccountCollection.NumAccounts)
+        Assert.Equal("Paper Account", oEngine.DefaultBroker.DefaultAccount.AccountName)
+        Assert.Equal(100000.0, oEngine.DefaultBroker.DefaultAccount.CurrentEquity)
+        ' And the default trade plan template, an entry at market, under [TradePlans] DefaultPlan.
+        Assert.Equal("Default", oEngine.TradePlanManager.DefaultTemplate)
+        Assert.Equal(IOrder.enuOrderType.enuMarket, oEngine.TradePlanManager.TradePlanTemplate("Default").LongPlan.Steps(0).Conditions(0).Orders(0).OrderType)
         ' The broker clients' threads hand their server messages to the engine's thread synch: its window is there.
         Assert.True(CType(GetType(CBrokerManager).GetField("moThreadSynch", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oEngine), frmThreadSynch).IsHandleCreated)
         ' The database updates found it current.

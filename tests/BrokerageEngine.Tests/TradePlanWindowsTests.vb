@@ -83,15 +83,15 @@ Public Class TradePlanWindowsTests
         Dim sError As String = ""
         Assert.True(oEngine.GlobalTradePlanManager.ManageTemplates(True, sError), sError)
 
-        ' Both made (one step each), listed by name; with none chosen the first is the default.
-        Assert.Equal({"Breakout|Stocks/Futures|1|Yes", "Swing|Stocks/Futures|1|"}, asAfterNew)
-        Assert.Equal({"Breakout|Stocks/Futures|1|", "Swing|Stocks/Futures|1|Yes"}, asAfterDefault)
+        ' Both made (one step each), listed by name beside the first start's default template.
+        Assert.Equal({"Breakout|Stocks/Futures|1|", "Default|Stocks/Futures|1|Yes", "Swing|Stocks/Futures|1|"}, asAfterNew)
+        Assert.Equal({"Breakout|Stocks/Futures|1|", "Default|Stocks/Futures|1|", "Swing|Stocks/Futures|1|Yes"}, asAfterDefault)
         Assert.Equal("Swing", sDefault)
-        Assert.Equal({"Swing|Stocks/Futures|1|Yes"}, asAfterDelete)
+        Assert.Equal({"Default|Stocks/Futures|1|", "Swing|Stocks/Futures|1|Yes"}, asAfterDelete)
         ' The folder keeps what the window did, and the broker's plans read it: a plan made from the default enters at market.
-        Assert.Equal({"Swing"}, Directory.GetFiles(Path.Combine(msDir, "TradePlans")).Select(Function(f) Path.GetFileNameWithoutExtension(f)).ToArray())
+        Assert.Equal({"Default", "Swing"}, Directory.GetFiles(Path.Combine(msDir, "TradePlans")).Select(Function(f) Path.GetFileNameWithoutExtension(f)).OrderBy(Function(s) s).ToArray())
         oEngine.TradePlanManager.CacheTemplates()
-        Assert.Equal({"Swing"}, oEngine.TradePlanManager.TemplateNames().ToArray())
+        Assert.Equal({"Default", "Swing"}, oEngine.TradePlanManager.TemplateNames().ToArray())
         Dim oPlan As ITradePlan = oEngine.TradePlanManager.TradePlanTemplate(oEngine.TradePlanManager.DefaultTemplate).LongPlan
         Assert.Equal(IOrder.enuOrderType.enuMarket, oPlan.Steps(0).Conditions(0).Orders(0).OrderType)
         Assert.Equal(100.0F, oPlan.Steps(0).Conditions(0).Orders(0).QuantityPercent)
