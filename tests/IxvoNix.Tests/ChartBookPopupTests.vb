@@ -46,9 +46,11 @@ Public Class ChartBookPopupTests
         Try
             Choose(oMain.mnuPopupChartBookNewPage, "Week")
             Assert.Equal("Week", goProfile.ChartBookPage)
-            ' Add Layout puts the active chart (the profile's ACME) on the page.
+            ' Add Layout puts the active chart on the page (its symbol, daily).
             oMain.mnuPopupChartBookAdd.PerformClick()
-            Assert.Equal({"ACME,2,1,0"}, File.ReadAllLines(Path.Combine(msDir, "ChartBooks", "Week", "Charts.txt")))
+            Dim asCharts() As String = File.ReadAllLines(Path.Combine(msDir, "ChartBooks", "Week", "Charts.txt"))
+            Assert.Equal(1, asCharts.Length)
+            Assert.EndsWith(",2,1,0", asCharts(0))
             Converted().FormMouseUp(0, enuMouseButtons.enuRightButton, 0, 10, 10)
             Assert.True(oMain.mnuPopupChartBookCopyLayout.Enabled)
             oMain.mnuPopupChartBook.Close()
@@ -56,7 +58,7 @@ Public Class ChartBookPopupTests
             ' Copy to New Layout: a new page (its name offered) with the page's charts.
             Choose(oMain.mnuPopupChartBookCopyLayout, Nothing)
             Assert.Equal("Week Copy", goProfile.ChartBookPage)
-            Assert.Equal({"ACME,2,1,0"}, File.ReadAllLines(Path.Combine(msDir, "ChartBooks", "Week Copy", "Charts.txt")))
+            Assert.Equal(asCharts, File.ReadAllLines(Path.Combine(msDir, "ChartBooks", "Week Copy", "Charts.txt")))
             Choose(oMain.mnuPopupChartBookRename, "Month")
             Assert.Equal("Month", goProfile.ChartBookPage)
             Assert.Equal(asBefore.Concat({"Month", "Week"}).OrderBy(Function(s) s), Pages())

@@ -16,18 +16,26 @@ Public Class TradeThrottleTests
     <Fact>
     Public Sub EnterTradesShowsAndSubmitsTheSignalsQuantityInTheDefaultAccount()
         Program.Main()
+        Converted().mnuFileOpenProfileClick("Default")
         Dim sErrors As String = LoggedErrors()
-        goGlobals.gdbProfile.Execute("CREATE TABLE [FocusList_All Strategies_2_1] ([Symbol] TEXT(50), [Sig] LONG)")
-        goGlobals.gdbProfile.Execute("INSERT INTO [FocusList_All Strategies_2_1] VALUES ('ACME', 1)")
-        Dim oAccount As IAccount = goBrokerManager.DefaultBroker.DefaultAccount
-        Assert.Equal("Paper Account", oAccount.AccountName)
-        Converted().mnuViewTradeThrottleClick()
+        ' The shipped default account (other tests may have made another the default since).
+        Dim oBroker As IBrokerClient = goBrokerManager.DefaultBroker
+        Dim sDefault As String = oBroker.DefaultAccount.AccountName
+        oBroker.SetDefaultAccount("Paper Account")
+        Assert.Equal(100000.0, oBroker.DefaultAccount.CurrentEquity)
+        ' ACME's long signal in the analysis' all-strategies table (made when no analysis made it yet).
+        Const TABLE As String = "[FocusList_All Strategies_2_1]"
+        Dim bTable As Boolean = goGlobals.gdbProfile.TableDefs.Cast(Of DAO.TableDef)().Any(Function(o) String.Compare(o.Name, "FocusList_All Strategies_2_1", True) = 0)
+        If Not bTable Then goGlobals.gdbProfile.Execute("CREATE TABLE " & TABLE & " ([Symbol] TEXT(50), [Sig] LONG)")
+        goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] = 'ACME'")
+        goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', 1)")
         Dim oThrottle As frmThrottleBase = Nothing
-        Assert.True(WaitFor(Function()
-                                oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
-                                Return oThrottle IsNot Nothing
-                            End Function), LoggedErrors())
         Try
+            Converted().mnuViewTradeThrottleClick()
+            Assert.True(WaitFor(Function()
+                                    oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
+                                    Return oThrottle IsNot Nothing
+                                End Function), LoggedErrors())
             CType(Ctl(oThrottle, "trkLSRatio"), TrackBar).Value = 6
             Dim sShown As String = Nothing
             Dim oTimer As New Timer With {.Interval = 100}
@@ -47,12 +55,13 @@ Public Class TradeThrottleTests
             oThrottle.cmdTrade.PerformClick()
             oTimer.Dispose()
             Assert.Equal("Trade Throttle Trades: Paper Account", sShown)
-            Dim colOrders As List(Of IOrder) = goBrokerManager.DefaultBroker.HistOrderCollection.Orders.Concat(goBrokerManager.DefaultBroker.OpenOrderCollection.Orders).ToList()
-            Assert.Equal({"ACME 168 Paper Account"}, colOrders.Select(Function(o) o.Symbol & " " & o.Quantity & " " & o.AccountName).ToArray())
+            Dim colOrders As List(Of IOrder) = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Where(Function(o) o.AccountName = "Paper Account").ToList()
+            Assert.Equal({"ACME 168"}, colOrders.Select(Function(o) o.Symbol & " " & o.Quantity).ToArray())
             Assert.Equal(sErrors, LoggedErrors())
         Finally
-            oThrottle.Close()
-            goGlobals.gdbProfile.Execute("DROP TABLE [FocusList_All Strategies_2_1]")
+            If oThrottle IsNot Nothing Then oThrottle.Close()
+            If bTable Then goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] = 'ACME'") Else goGlobals.gdbProfile.Execute("DROP TABLE " & TABLE)
+            oBroker.SetDefaultAccount(sDefault)
         End Try
     End Sub
 
