@@ -653,10 +653,12 @@ Partial Public Class CTradePlanManager
     ''' <summary>
     ''' Creates the throttle unless it is open (bReopen, or another method open, closes it first),
     ''' and shows its window from dStartDate: the base throttle, else the profile's PrivoTra
-    ''' method ([PrivoTra] CurrentMethod); a method 084 did not load (its licence) shows nothing.
+    ''' method ([PrivoTra] CurrentMethod); a method 084 did not load (its licence) shows nothing and
+    ''' leaves the open one.
     ''' </summary>
     Public Sub ShowTradeThrottle(ByVal dStartDate As Date, ByVal bBaseThrottle As Boolean, ByVal bReopen As Boolean) Implements ITradePlanManager.ShowTradeThrottle
         Dim sMethod As String = If(bBaseThrottle, "Throttle", CStr(goProfileIni.LoadData("PrivoTra", "CurrentMethod", "Mean Strength")))
+        If Not VTVotingEngine110.modSDK.gcolAllPrivoTraMethods.Contains(sMethod) Then Exit Sub
         If bReopen OrElse (moThrottle IsNot Nothing AndAlso moThrottle.Name <> sMethod) Then CloseTradeThrottle(False)
         If moThrottle Is Nothing Then moThrottle = VTVotingEngine110.CVotingEngineLib.CreatePrivoTraMethodObject(CStr(VTVotingEngine110.modSDK.gcolAllPrivoTraMethods(sMethod)))
         If moThrottle Is Nothing Then Exit Sub

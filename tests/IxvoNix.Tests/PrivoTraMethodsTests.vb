@@ -40,6 +40,11 @@ Public Class PrivoTraMethodsTests
         Dim oChoice As ToolStripDropDownItem = CType(Item("ToolStripDropDownSwitchPrivoTra"), ToolStripDropDownItem)
         Assert.Equal({"Throttle"}, modSDK.gcolAllPrivoTraMethods.Keys.Cast(Of String)().ToArray())
         Assert.Equal(0, oChoice.DropDownItems.Count)
+        ' View > PrivoTra on a method the loader did not list shows nothing and leaves the throttle open.
+        Converted().mnuViewTradeThrottleClick()
+        modUtilityMain.goProfileIni.SaveData("PrivoTra", "CurrentMethod", "Sector")
+        Item("mnuViewPrivoTra").PerformClick()
+        Assert.Equal({"frmTradeThrottle"}, MethodWindows())
 
         Dim asNames() As String = ListedBehindTheLicence()
         Try
