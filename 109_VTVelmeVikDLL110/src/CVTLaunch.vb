@@ -95,6 +95,7 @@ Partial Public Class CVTLaunch
             If Not StartLibraries() Then Return False
 
             moMain = New CVTMain(Me, oUI)
+            If Not masPrivoTraMethods Is Nothing Then UpdatePrivoTraUI(masPrivoTraMethods)
             ' From here the window's menus, timers and events reach the object.
             oLib.Init(moMain)
             If Not moMain.Start() Then Return False
@@ -181,6 +182,9 @@ Partial Public Class CVTLaunch
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
         goEasySetupManager.Load(AppPath & "EasySetups")
+        ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
+        goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
+        goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
