@@ -318,7 +318,7 @@ Public Class frmImportSettings
 
         mbProfiles = True
         ' Profile files whose names start with "_" are not imported.
-        Return CopyFiles(sPriorProductPath & "\Profiles", modAppUtils.AppPath & "\Profiles", ".vtp", "_", TL("Confirm Profile Replace"), TL("The profile '%1' already exists."), TL("Would you like to overwrite the existing profile?"))
+        Return CopyFiles(sPriorProductPath & "\Profiles", modAppUtils.AppPath & "\PROFILES", ".vtp", "_", TL("Confirm Profile Replace"), TL("The profile '%1' already exists."), TL("Would you like to overwrite the existing profile?"))
 
     End Function
 

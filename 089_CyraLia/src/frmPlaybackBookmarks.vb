@@ -106,7 +106,7 @@ Public Class frmPlaybackBookmarks
 		moGrid = New CGrid(tdbBookmarks, CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 
 		' Each world name has its own profile database under Profiles.
-		Dim sMasterPath As String = AppPath & "\Profiles\" & goWorld.Name & ".vtp"
+		Dim sMasterPath As String = AppPath & "\PROFILES\" & goWorld.Name & ".vtp"
 		moConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sMasterPath)
 		moConn.Open()
 

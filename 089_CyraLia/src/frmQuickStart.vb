@@ -24,7 +24,7 @@ Public Class frmQuickStart
     Try
 
       ' The built-in address is used when the ini file or key gives no value.
-      msURL = CIni.LoadStringFromIni("\Database\VTWeb.ini", "URLs", "VTHelpCenter", "http://help.example/GetStarted")
+      msURL = CIni.LoadStringFromIni("\Database\VTWeb.INI", "URLs", "VTHelpCenter", "http://help.example/GetStarted")
       ' The link covers only the 33 characters of "Getting Started with VelmeVik", so the
       ' trailing period in the label text (34 characters) is not clickable. The URL travels as the
       ' link data.

@@ -194,7 +194,7 @@ Public Class frmServerSettings
 
         ' get server names
         Do
-            sTemp = Trim$(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.ini", "ServerScans", "SRV" & (mnNumServers + 1), ""))
+            sTemp = Trim$(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.INI", "ServerScans", "SRV" & (mnNumServers + 1), ""))
             If Len(sTemp) Then
                 ReDim Preserve masServers(mnNumServers)
                 masServers(mnNumServers) = sTemp
@@ -204,7 +204,7 @@ Public Class frmServerSettings
 
         ' get the ports that can be used to connect to servers
         Do
-            sTemp = Trim$(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.ini", "ServerScans", "PORT" & (mnNumPorts + 1), ""))
+            sTemp = Trim$(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.INI", "ServerScans", "PORT" & (mnNumPorts + 1), ""))
             If Len(sTemp) Then
                 ReDim Preserve malPorts(mnNumPorts)
                 malPorts(mnNumPorts) = CLng(sTemp)

@@ -27,7 +27,7 @@ Friend Module CyraLiaFolder
 
     Friend Function NewFolder(ByVal ParamArray aoPeriods() As CPeriod) As String
         msDir = Path.Combine(Path.GetTempPath(), "cyralia-" & Guid.NewGuid().ToString("N"))
-        For Each sFile As String In {"Database/ExchangeInfo.otd", "Database/VTWeb.ini", "Dlls/Vendors.otd", "Dlls/VTIndicators110.dll", "Lists/US/Symbols32.vtd",
+        For Each sFile As String In {"Database/ExchangeInfo.otd", "Database/VTWeb.INI", "Dlls/Vendors.otd", "Dlls/VTIndicators110.dll", "Lists/US/Symbols32.vtd",
                                      "Bitmaps/VelmeVik.ico", "Bitmaps/SplashScreen110TKE.bmp", "Textures/AlertGraph.bmp", "ChartTemplates/Default.vtd",
                                      "Database/Assistants.otd", "Patterns.otd"}
             CopyFromProgram(sFile)

@@ -149,7 +149,7 @@ Public Class FormsTests
         End Using
         Assert.Equal("trader", goGlobals.goIni.LoadData("ServerScan Settings", "Username", ""))
         Assert.Equal("secret", goGlobals.goIni.LoadData("ServerScan Settings", "Password", ""))
-        ' The servers come from Database\VTWeb.ini as the build ships it.
+        ' The servers come from Database\VTWeb.INI as the build ships it.
         Dim asServers() As String = Nothing, lPort As Long, sUser As String = Nothing, sPassword As String = Nothing, nTimeout As Integer
         Using oForm As New frmServerSettings
             oForm.GetLoginInfo(asServers, lPort, sUser, sPassword, nTimeout)

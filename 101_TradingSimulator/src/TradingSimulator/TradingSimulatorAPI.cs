@@ -912,7 +912,7 @@ namespace TradingSimulator
             if (modUtilityMain.goOTProcessCallback != null)
                 modUtilityMain.goOTProcessCallback.DownloadWEBIniFile(false);
 
-            sServer = CIni.LoadStringFromIni(modAppUtils.AppPath + @"/Database/VTWeb.ini", "TradingGameServer", "Server1", string.Empty);
+            sServer = CIni.LoadStringFromIni(modAppUtils.AppPath + @"/Database/VTWeb.INI", "TradingGameServer", "Server1", string.Empty);
             if (sServer != string.Empty)
             {
                 m_listServers.Add(sServer);
