@@ -258,9 +258,12 @@ Partial Public Class CVTLaunch
         oDataServer.InitializeDataFeedSettings()
     End Sub
 
-    ''' <summary>Where the OmniData history and lists are kept.</summary>
+    ''' <summary>
+    ''' Where the OmniData history and lists are kept: DALRIZA.INI's [OmniData] Path, else the OmniData
+    ''' folder beside the program folder, as the data maintenance (044) finds it.
+    ''' </summary>
     Friend Function OmniDataPath() As String
-        Dim sPath As String = AppPath & "OmniData"
+        Dim sPath As String = CIni.LoadStringFromIni(QuariVex.GetDalrizaIniFile(), "OmniData", "Path", Path.Combine(Path.GetDirectoryName(AppPath.TrimEnd("\"c)), "OmniData"))
         Directory.CreateDirectory(sPath)
         Return sPath
     End Function
