@@ -34,11 +34,13 @@ CREATE TABLE [CountrySpecificSymbols] ([VendorID] INT, [CountryCode] TEXT(255) C
     [Prefix] TEXT(255) COLLATE NOCASE, [Suffix] TEXT(255) COLLATE NOCASE, [Replacement] TEXT(255) COLLATE NOCASE);
 INSERT INTO [CountrySpecificSymbols] VALUES (4, 'CA', 1, 'C.', '', '');
 
+-- The contributor '' (the vendor's own) and the spot code 'A0' are the defaults that 034's
+-- CVendorUtils names and the account form preselects.
 CREATE TABLE [ForexContributors] ([Code] TEXT(255) COLLATE NOCASE, [Description] TEXT(255) COLLATE NOCASE);
-INSERT INTO [ForexContributors] VALUES ('FXCM', 'FXCM');
+INSERT INTO [ForexContributors] VALUES ('', 'Default'), ('FXCM', 'FXCM');
 
 CREATE TABLE [ForexSpotForwardCodes] ([Code] TEXT(255) COLLATE NOCASE, [Description] TEXT(255) COLLATE NOCASE);
-INSERT INTO [ForexSpotForwardCodes] VALUES ('ON', 'Overnight'), ('TN', 'Tomorrow next'), ('SN', 'Spot next'),
+INSERT INTO [ForexSpotForwardCodes] VALUES ('A0', 'Spot'), ('ON', 'Overnight'), ('TN', 'Tomorrow next'), ('SN', 'Spot next'),
     ('1W', 'One week'), ('1M', 'One month'), ('3M', 'Three months'), ('6M', 'Six months'), ('1Y', 'One year');
 
 COMMIT;
