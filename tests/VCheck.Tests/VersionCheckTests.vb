@@ -62,7 +62,7 @@ Public Class VersionCheckTests
         Try
             Dim sLog As String = LogText
             Assert.Contains("Version Check Log for VelmeVik", sLog)
-            Assert.Matches("\*error\*\s+" & msProduct.Replace(".", "\.") & "\s+0\.0\.0\.0\s+9\.9\.9\.9", sLog)
+            Assert.Matches("\*error\*\s+" & msProduct.Replace(".", "\.") & "\s+11\.0\.0\.0\s+9\.9\.9\.9", sLog)
             Assert.Matches("\*error\*\s+Missing\.exe\s+N/A", sLog)
             Assert.Matches("newer:\s+System\.dll\s+4\.", sLog)
             Assert.Matches("\*error\*\s+System\.Xml\.dll\s+4\.", sLog)
@@ -84,7 +84,7 @@ Public Class VersionCheckTests
             Assert.True(oForm.cmdUpdateINI.Visible)
             oForm.cmdUpdateINI.PerformClick()
             Dim sIni As String = File.ReadAllText(Path.Combine(msDir, "Database", "vtcln.ini"))
-            Assert.Contains(msProduct & "=0.0.0.0", sIni)
+            Assert.Contains(msProduct & "=11.0.0.0", sIni)
             Assert.Contains("Missing.exe=1.0.0.0", sIni)
         Finally
             oForm.Close()
