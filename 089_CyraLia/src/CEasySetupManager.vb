@@ -1087,6 +1087,8 @@ Public Class CEasySetupManager
             ' Cleared so Finally does not close the writer a second time.
             oXmlWriter = Nothing
             FileSystem.Rename(sTempFile, sFile)
+            ' The user's own default setup is the profile's, where LoadSettings looks for it.
+            If goProfileIni IsNot Nothing Then goProfileIni.SaveData("Global", "DefaultSetup", msDefaultSetup)
 
         Catch ex As System.Exception
             LogError(ex, Err.Number, Err.Description, True)

@@ -45,7 +45,7 @@ Friend Module Program
         For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists", "ChartTemplates"}
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then Link(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
-        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "Results", "VBA", "TradeScope", Path.Combine("..", "OmniData")}
+        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "Results", "VBA", "TradeScope", "EasySetups", Path.Combine("..", "OmniData")}
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
