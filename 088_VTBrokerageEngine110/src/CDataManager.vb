@@ -412,6 +412,9 @@ Public Class CDataManager
                 If oDP.NumRec = 0 Then
                     'Load Data
                     Call oRTData.LoadData("", 0)
+                    ' A feed's symbol that nothing has charted has no stored bars: its bars are
+                    ' asked of the feed and waited for, as a chart asks for them.
+                    If oRTData.StreamingData AndAlso oRTData.DP(nPeriodicity, nCompression).NumRec = 0 Then oRTData.RequestAllMissingData(True, 30, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
                     oDP = CType(oRTData.DP(nPeriodicity, nCompression), CNSDPBase)
                 End If
             End If

@@ -244,8 +244,15 @@ Public Class CSignalWatch
         Return VTProcess110.modMain.goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, oNotify)
     End Function
 
+    ''' <summary>The data server's object of the symbol, with the symbol's data source (as a chart's), so that a feed's symbol can ask the feed for its bars.</summary>
     Public Function GetDataReferenceEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal oNotify As IOTDataNotify, ByVal oNotifyTicks As IOTDataNotifyTicks) As IOTRTData Implements IOTSignalWatch.GetDataReferenceEx
-        Return VTProcess110.modMain.goDataServer.GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
+        Dim oData As VTProcess110.CRTData = VTProcess110.modMain.goDataServer.GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
+        If Not oData Is Nothing AndAlso Len(oData.DataSource) = 0 AndAlso Not goWorld Is Nothing Then
+            Dim sDataSource As String = String.Empty, sDataPath As String = String.Empty
+            CType(goWorld, CWorld).GetDataSource(sSymbol, sDataSource, sDataPath)
+            oData.SetDataSource(sDataSource, sDataPath)
+        End If
+        Return oData
     End Function
 
     Public Sub FreeDataReference(ByVal oData As IOTRTData, ByVal oNotify As IOTDataNotify) Implements IOTSignalWatch.FreeDataReference
