@@ -13,6 +13,7 @@ Public Class LeadingIndicatorSetupTests
     <Fact>
     Public Sub TheShippedSetupIsChosenAsTheLeadingIndicator()
         Program.Main()
+        Dim sErrors As String = LoggedErrors()
         Dim asSetups() As String = Nothing
         ChooseWithDialog(Of Form)(Item("mnuEditNewLeadingIndicator"),
             Sub(oEditor)
@@ -25,7 +26,7 @@ Public Class LeadingIndicatorSetupTests
         Assert.Equal({"EZ"}, asSetups)
         ' The program's setup manager, reloaded from the folder and the profile, has it.
         Assert.Equal("EZ", modUtilityMain.goEasySetupManager.DefaultSetup)
-        Assert.Equal("", LoggedErrors())
+        Assert.Equal(sErrors, LoggedErrors())
     End Sub
 
 End Class

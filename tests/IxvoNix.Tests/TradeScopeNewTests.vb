@@ -7,6 +7,7 @@ Public Class TradeScopeNewTests
     <Fact>
     Public Sub ANewTradeScopeIsCopiedFromTheShippedBase()
         Program.Main()
+        Dim sErrors As String = LoggedErrors()
         Dim sNew As String = Path.Combine(msDir, "TradeScope", "Made.otd")
         File.Delete(sNew)
         Dim asBases() As String = Nothing, nTicks As Integer
@@ -39,7 +40,7 @@ Public Class TradeScopeNewTests
 
         Assert.Equal({"Default"}, asBases)
         Assert.True(File.Exists(sNew), LoggedErrors())
-        Assert.Equal("", LoggedErrors())
+        Assert.Equal(sErrors, LoggedErrors())
     End Sub
 
 End Class

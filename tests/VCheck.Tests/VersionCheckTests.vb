@@ -27,7 +27,7 @@ Public Class VersionCheckTests
         File.Copy(GetType(System.Xml.XmlDocument).Assembly.Location, Path.Combine(msDir, "Dlls", "System.Xml.dll"))
         File.WriteAllText(Path.Combine(msDir, "Database", "vtcln.ini"), String.Join(vbCrLf, New String() {
             "[GENERAL]", "PRODUCT=" & msProduct, "ProductName=VelmeVik", "ProjectINI=Database\VTWeb.INI",
-            "[VTDIR]", msProduct & "=9.9.9.9", "Missing.exe=1.0.0.0",
+            "[VTDIR]", msProduct & "=99.9.9.9", "Missing.exe=1.0.0.0",
             "[VTDIRDlls]", "System.dll=2.0.0.0", "System.Xml.dll=9.0.0.0"}))
         Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & msProduct)
             oKey.SetValue("Path", msDir)
@@ -62,7 +62,7 @@ Public Class VersionCheckTests
         Try
             Dim sLog As String = LogText
             Assert.Contains("Version Check Log for VelmeVik", sLog)
-            Assert.Matches("\*error\*\s+" & msProduct.Replace(".", "\.") & "\s+11\.0\.0\.0\s+9\.9\.9\.9", sLog)
+            Assert.Matches("\*error\*\s+" & msProduct.Replace(".", "\.") & "\s+11\.0\.0\.0\s+99\.9\.9\.9", sLog)
             Assert.Matches("\*error\*\s+Missing\.exe\s+N/A", sLog)
             Assert.Matches("newer:\s+System\.dll\s+4\.", sLog)
             Assert.Matches("\*error\*\s+System\.Xml\.dll\s+4\.", sLog)
