@@ -502,6 +502,8 @@ public class RTManager : IOTRealTimeClient
 			Terminate();
 
 			mbTerminating = false;
+			// Terminate let go of the delivery delegate: it is made again for this session.
+			moDelSendEvent = new DelegateSendEvent(SendEventDelegate);
 			// The first tick comes after 500 ms, then every 100 ms. The timer is created before
 			// the feed is initialized, so events raised during initialization are drained too.
 			moProcessEventsTimer = new Timer(new TimerCallback(ProcessEventsTimer), null, 500, 100);

@@ -455,6 +455,8 @@ Public Class frmDataSettings
             End If
 
             bBatchDownload = IsBatchDownload()
+            ' What OK saves is the choice the form shows (the designer's Real Time, or the user's click).
+            If mbOmniData AndAlso Not mbInitializing Then mbOmniDataEOD = optOmnidataEOD.Checked
 
             bEndOfDay = oPlugins.EndOfDay(sService)
 

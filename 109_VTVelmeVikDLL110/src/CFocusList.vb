@@ -7,9 +7,12 @@ Imports VTProcess110
 ''' The focus list: the profile's symbols in a grid on the main window's panel, a row a symbol,
 ''' grouped by their group, with the columns the profile shows (its Columns settings: the symbol's
 ''' name, exchange and the last bar's prices by default). A double click charts the symbol; the
-''' right button opens the list's popup menu, or on a heading the columns' menu.
+''' right button opens the list's popup menu, or on a heading the columns' menu. The list holds the
+''' data server's object of each row's symbol, so that its values follow the data (the feed's ticks,
+''' loads and reloads).
 ''' </summary>
 Friend Class CFocusList
+    Implements IOTDataNotify
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
     Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice"}
@@ -17,6 +20,11 @@ Friend Class CFocusList
 
     Private ReadOnly moMain As CVTMain
     Private WithEvents moGrid As DataGridView
+    ''' <summary>The data server's objects of the listed symbols, by symbol.</summary>
+    Private ReadOnly mcolData As New Dictionary(Of String, CRTData)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The symbols whose data changed (told from any thread), drawn anew by the timer.</summary>
+    Private ReadOnly mcolChanged As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private WithEvents moTimer As Timer
 
     Friend Sub New(ByVal oMain As CVTMain)
         moMain = oMain
@@ -35,6 +43,7 @@ Friend Class CFocusList
                                         .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .RowHeadersVisible = False,
                                         .BackgroundColor = Drawing.SystemColors.Window, .Name = "FocusList"}
         oPanel.Controls.Add(moGrid)
+        moTimer = New Timer With {.Interval = 250, .Enabled = True}
         Return moGrid
     End Function
 
@@ -56,18 +65,92 @@ Friend Class CFocusList
         Dim sGroup As String = CType(goWorld, CWorld).SelectedGroup
         Dim atSymbols() As tSymbol = Nothing
         goWorld.GetAllSymbols(atSymbols)
+        Dim colListed As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For Each tSymbol As tSymbol In atSymbols
             If moMain.UI.mnuViewList2Checked AndAlso Len(sGroup) > 0 AndAlso String.Compare(tSymbol.sGroup, sGroup, True) <> 0 Then Continue For
             Dim aoValues As New List(Of Object) From {tSymbol.sGroup, tSymbol.sSymbol}
-            Dim oData As CRTData = modMain.goDataServer.GetReference(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, Nothing)
-            Dim oDP As IOTDP = If(oData Is Nothing, Nothing, oData.DPObject(enuPeriodicity.enuPeriodDaily, 1))
+            colListed.Add(tSymbol.sSymbol)
+            Dim oDP As IOTDP = DailyBars(tSymbol)
             For Each sColumn As String In colColumns
                 aoValues.Add(Value(sColumn, tSymbol, oDP))
             Next
-            If Not oData Is Nothing Then modMain.goDataServer.FreeReference(oData, Nothing)
-            oGrid.Rows.Add(aoValues.ToArray())
+            oGrid.Rows(oGrid.Rows.Add(aoValues.ToArray())).Tag = tSymbol
+        Next
+        ' The symbols no longer listed are let go of.
+        For Each sSymbol As String In mcolData.Keys.Where(Function(s) Not colListed.Contains(s)).ToList()
+            modMain.goDataServer.FreeReference(mcolData(sSymbol), Me)
+            mcolData.Remove(sSymbol)
         Next
     End Sub
+
+    ''' <summary>
+    ''' The symbol's daily bars: the data server's object of the symbol from its data source (as its
+    ''' chart takes it), held while the symbol is listed; its missing bars are asked for once.
+    ''' </summary>
+    Private Function DailyBars(ByVal tSymbol As tSymbol) As IOTDP
+        Dim oData As CRTData = Nothing
+        If Not mcolData.TryGetValue(tSymbol.sSymbol, oData) Then
+            Dim sDataSource As String = String.Empty, sDataPath As String = String.Empty
+            CType(goWorld, CWorld).GetDataSource(tSymbol.sSymbol, sDataSource, sDataPath)
+            With tSymbol
+                oData = modMain.goDataServer.GetReferenceVTEx(.sSymbol, If(Len(.sDisplaySymbol) > 0, .sDisplaySymbol, .sSymbol), .sName, .sCountry, .sExchange, .sGroup, .nSymbolType, sDataSource, sDataPath, True, True, Me, Nothing)
+            End With
+            If oData Is Nothing Then Return Nothing
+            mcolData(tSymbol.sSymbol) = oData
+            oData.RequestAllMissingData(False, 0, True, False)
+        End If
+        Return oData.DPObject(enuPeriodicity.enuPeriodDaily, 1)
+    End Function
+
+    ''' <summary>The symbol's data changed: its row is drawn anew at the timer's next tick (any thread may tell).</summary>
+    Friend Sub DataChanged(ByVal sSymbol As String)
+        SyncLock mcolChanged
+            mcolChanged.Add(sSymbol)
+        End SyncLock
+    End Sub
+
+    ''' <summary>The rows of the symbols whose data changed show their values anew.</summary>
+    Private Sub moTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles moTimer.Tick
+        Dim asChanged() As String
+        SyncLock mcolChanged
+            asChanged = mcolChanged.ToArray()
+            mcolChanged.Clear()
+        End SyncLock
+        If asChanged.Length = 0 OrElse moGrid Is Nothing OrElse moGrid.IsDisposed Then Exit Sub
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            If oRow.Tag Is Nothing OrElse Not asChanged.Contains(CStr(oRow.Cells("Symbol").Value), StringComparer.OrdinalIgnoreCase) Then Continue For
+            Dim tSymbol As tSymbol = CType(oRow.Tag, tSymbol)
+            Dim oDP As IOTDP = DailyBars(tSymbol)
+            For Each oCell As DataGridViewCell In oRow.Cells
+                Dim sColumn As String = moGrid.Columns(oCell.ColumnIndex).Name
+                If sColumn <> "Group" AndAlso sColumn <> "Symbol" Then oCell.Value = Value(sColumn, tSymbol, oDP)
+            Next
+        Next
+    End Sub
+
+    Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+        DataChanged(oRTData.Symbol)
+    End Sub
+
+    Private Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+        DataChanged(oRTData.Symbol)
+    End Sub
+
+    Private Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+        DataChanged(oRTData.Symbol)
+    End Sub
+
+    Private ReadOnly Property Name() As String Implements IOTDataNotify.Name
+        Get
+            Return "FocusList"
+        End Get
+    End Property
+
+    Private ReadOnly Property IsChart() As Boolean Implements IOTDataNotify.IsChart
+        Get
+            Return False
+        End Get
+    End Property
 
     ''' <summary>A column's value for the symbol: its own fields, or its last daily bar's.</summary>
     Private Shared Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object

@@ -537,8 +537,9 @@ Partial Public Class CVTLaunch
         Next
     End Sub
 
-    ''' <summary>The symbol's row changed: its charts are drawn again.</summary>
+    ''' <summary>The symbol's row changed: it shows its values anew, its charts are drawn again.</summary>
     Public Sub frmFocusListRefreshRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListRefreshRow
+        If Not moMain Is Nothing Then moMain.FocusList.DataChanged(sSymbol)
         ChartBookReload(False, sSymbol)
     End Sub
 

@@ -683,11 +683,13 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
-        ' The data settings' feed is signed in to.
+        ' The data settings' feed is signed in to (again while the user asks to retry); once signed in, the symbols' data is streamed.
         Dim sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost As String
         Dim nTimeout As Short
         CType(moLaunch, IOTProcessCallback).GetLoginInfo(sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost, nTimeout)
-        If VTProcess110.modMain.goDataServer.InitializeRealtime(sService, sFeed, sLibrary, sProgID, sHost, sUser, sPassword, nTimeout) Then
+        Do While VTProcess110.modMain.goDataServer.InitializeRealtime(sService, sFeed, sLibrary, sProgID, sHost, sUser, sPassword, nTimeout)
+        Loop
+        If VTProcess110.modMain.goDataServer.RTInitialized Then
             VTProcess110.modMain.goDataServer.StartRTProcessing(True)
             moUI.mnuToolsInitializeDatafeedCaption = TL("Reconnect Datafeed")
         End If
