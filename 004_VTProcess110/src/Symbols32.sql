@@ -60,12 +60,14 @@ CREATE TABLE [Commodities] ([Commodity] TEXT(20) COLLATE NOCASE NOT NULL, [Name]
 
 -- Lists: the symbol lists the file holds (a list's display name and its table), which the symbol
 -- list window reads of every .vtd in Lists\<country>\ (Edit > Symbol List looks an added symbol up in
--- them and needs one at least); the one list, All Stocks, holds the file's stocks in a list's layout.
+-- them and needs one at least); the one list, Stocks, holds the file's stocks in a list's layout. A list's
+-- name gives its symbols' type (frmSymbolList.GetSymbolTypeFromDisplayName): a plain name is a stock list,
+-- "All Stocks" the composite of all stock lists, whose type the add-symbol dialog doesn't offer.
 CREATE TABLE [Lists] ([DisplayName] TEXT(255), [TableName] TEXT(255));
 CREATE TABLE [AllStocks] ([Symbol] TEXT(20) COLLATE NOCASE, [Country] TEXT(10), [Exchange] TEXT(50), [Type] SMALLINT, [Name] TEXT(100), [NVIndustry] TEXT(255), [TradeSession] SMALLINT);
 
 INSERT INTO [Stocks] ([Symbol], [Country], [Exchange], [SymbolType], [Name]) VALUES ('ACME', 'US', 'NASDAQ', 1, 'Acme Made Industries');
 INSERT INTO [AllStocks] SELECT [Symbol], [Country], [Exchange], [SymbolType], [Name], '', 0 FROM [Stocks];
-INSERT INTO [Lists] ([DisplayName], [TableName]) VALUES ('All Stocks', 'AllStocks');
+INSERT INTO [Lists] ([DisplayName], [TableName]) VALUES ('Stocks', 'AllStocks');
 
 COMMIT;

@@ -22,7 +22,7 @@ Public Class SymbolListAddTests
         Dim asLists() As String = Nothing
         Dim colMessages As New List(Of String)
         ' Each window as it shows: the symbol list window, the add-symbol dialog, the message boxes
-        ' (the dialog's "type not in the listed types" for the list's type, and Save's question).
+        ' (Save's question; the dialog takes the stock list's type).
         Dim oTimer As New Timer With {.Interval = 100}
         Dim bTyped, bFilled As Boolean
         Dim colSeen As New HashSet(Of Form)
@@ -45,7 +45,6 @@ Public Class SymbolListAddTests
                                                 oAddDialog = oForm
                                                 Ctl(Of TextBox)(oForm, "txtName").Text = "IBM Corp"
                                                 Ctl(Of ComboBox)(oForm, "cmbSymbolType").SelectedIndex = 0
-                                                ' (Clicked once the dialog takes input: its Load first shows the type message.)
                                                 oForm.BeginInvoke(Sub()
                                                                       Dim oOK As Button = Ctl(Of Button)(oForm, "cmdOK")
                                                                       If oOK.CanSelect Then oOK.PerformClick() Else bFilled = False
@@ -74,8 +73,8 @@ Public Class SymbolListAddTests
         Dim sSource As String = If(rs.EOF, "", CStr(rs.Fields("DataSource").Value))
         Converted().mnuFileOpenProfileClick("Default")
 
-        Assert.Contains("All Stocks", asLists)
-        Assert.Equal({"This Type is not in the listed types", "The profile has been modified. Do you want to save your changes?"}, colMessages)
+        Assert.Contains("Stocks", asLists)
+        Assert.Equal({"The profile has been modified. Do you want to save your changes?"}, colMessages)
         Assert.Equal(sErrors, LoggedErrors())
         Assert.Equal({"IBM"}, atSymbols.Select(Function(t) t.sSymbol))
         Assert.Equal(enuSymbolType.enuSymbolTypeStock, atSymbols(0).nSymbolType)
