@@ -1116,9 +1116,23 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupAddMarketScanGroupClick() Implements IVTMDIMain.mnuPopupAddMarketScanGroupClick
-        ' A group of a market scan's symbols (the scans' lists).
+        ' A group of a MarketScans scan's symbols: the scan chosen in 092's dialog among the scans' manager's lists.
         If goMarketScans Is Nothing Then Exit Sub
-        CType(moLaunch, IOTProcessCallback).InitializeServerScans()
+        Dim sGroup As String = String.Empty, sScan As String = String.Empty, sScanId As String = String.Empty
+        Using oForm As New QuariVex.frmAddMarketScansGroup
+            If Not oForm.GetMarketScan(sGroup, sScan, sScanId) Then Exit Sub
+        End Using
+        Dim atSymbols() As tSymbol = Nothing
+        goMarketScans.GetListSymbols(sScanId, atSymbols)
+        AddGroup(sGroup, atSymbols)
+    End Sub
+
+    ''' <summary>The symbols (as the profile, the symbols database or else the name given knows them) join the focus list in the group.</summary>
+    Private Sub AddGroup(ByVal sGroup As String, ByVal atSymbols As IEnumerable(Of tSymbol))
+        For Each tFound As tSymbol In atSymbols
+            Dim tDP, tSymbol As tSymbol
+            If CType(moLaunch, IOTProcessCallback).ResolveSymbolEx(tFound.sSymbol, tFound.sCountry, tFound.sExchange, enuSymbolType.enuSymbolTypeStock, tDP, tSymbol) Then MoveToGroup(tSymbol, sGroup, True)
+        Next
         RefreshFocusList()
     End Sub
 
@@ -1134,13 +1148,14 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupBuildETFGroupClick() Implements IVTMDIMain.mnuPopupBuildETFGroupClick
-        ' A group of the ETFs of the selected symbol's group (the symbols database's funds of that industry).
-        Dim tSymbol As tSymbol = SelectedSymbol()
-        If Len(tSymbol.sGroup) = 0 Then Exit Sub
-        For Each tOther As tSymbol In AllSymbols().Where(Function(t) t.nSymbolType = enuSymbolType.enuSymbolTypeFund)
-            MoveToGroup(tOther, tSymbol.sGroup & " ETF", True)
-        Next
-        RefreshFocusList()
+        ' A group of the selected ETF's holdings by their weights: 092's Build ETF Group dialog asks the
+        ' analytics service, signed in as the data settings' OmniData user.
+        Dim sSymbol As String = SelectedSymbol().sSymbol, sGroup As String = String.Empty
+        Dim atSymbols() As tSymbol = Nothing, nNum As Integer
+        Using oForm As New QuariVex.frmAddGroupForSymbol
+            If Not oForm.GetGroup(goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_Username", ""), goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_Password", ""), True, sSymbol, sGroup, atSymbols, nNum) Then Exit Sub
+        End Using
+        AddGroup(sGroup, atSymbols.Take(nNum))
     End Sub
 
     Public Sub mnuPopupAddSectorClick() Implements IVTMDIMain.mnuPopupAddSectorClick
