@@ -39,6 +39,7 @@ Public Class GroupsFromServicesTests
         oDB.Execute("INSERT INTO [Symbols] ([Symbol], [Name], [Country], [Exchange], [LastClose]) VALUES ('MSFT', 'Microsoft', 'US', 'NASDAQ', 400)")
         oDB.Execute("INSERT INTO [Lists] ([ListID], [FolderID], [ParentListID], [ListName], [SQLText]) VALUES (7, 1, 7, 'Over 100', '[LastClose] > 100')")
         oDB.Close()
+        Converted().mnuFileNewClick(Path.Combine(msDir, "PROFILES", "Scans.vtp"))
         Dim sErrors As String = LoggedErrors()
         ' MarketScans installed (its scans exported), then found by the program's scans manager as at a start.
         Run("MARKETSCANS.exe", """" & sScans & """", True)
