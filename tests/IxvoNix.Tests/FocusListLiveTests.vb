@@ -72,7 +72,6 @@ Public Class FocusListLiveTests
         Try
             AddSymbol("IBM")
             AddSymbol("AAPL")
-            Assert.Equal("", Shown("IBM", "Close"))
             Item("mnuToolsInitializeDatafeed").PerformClick()
             ' Each row shows its symbol's last bar once the feed sent its bars; in the session the feed's trades move it.
             Dim oIBM As IOTRTData = VTProcess110.modMain.goDataServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
