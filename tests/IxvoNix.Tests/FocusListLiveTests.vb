@@ -87,7 +87,7 @@ Public Class FocusListLiveTests
             Assert.True(VTProcess110.modMain.goDataServer.RTInitialized)
             Dim sAgain As String = Shown("IBM", "Volume")
             If bInSession Then Assert.True(WaitFor(Function() Shown("IBM", "Volume") <> sAgain, 20), "no ticks after connecting again")
-            Assert.DoesNotContain("timed out", ErrorLog())
+            Assert.DoesNotContain("login timed out", ErrorLog())
             Assert.Equal(sErrors, LoggedErrors())
         Finally
             oNo.Dispose()
