@@ -117,17 +117,18 @@ Friend Module Program
 
     ''' <summary>
     ''' A menu command chosen while the window it opens is modal: the window found once shown (not
-    ''' the main or a chart window) is handed to oSeen and closed. Returns the window seen (Nothing
-    ''' when none showed).
+    ''' the main or a chart window, nor one that was open before) is handed to oSeen and closed.
+    ''' Returns the window seen (Nothing when none showed).
     ''' </summary>
     Friend Function ChooseWithDialog(Of T As Form)(ByVal oItem As ToolStripItem, Optional ByVal oSeen As Action(Of T) = Nothing) As T
         Dim oFound As T = Nothing
+        Dim colBefore As List(Of T) = OpenForms(Of T)()
         Dim oTimer As New Timer With {.Interval = 100}
         Dim nTicks As Integer
         AddHandler oTimer.Tick, Sub()
                                     nTicks += 1
                                     For Each oForm As T In OpenForms(Of T)()
-                                        If oForm.Visible AndAlso Not TypeOf oForm Is IxvoNix.frmDirectX Then
+                                        If oForm.Visible AndAlso Not TypeOf oForm Is IxvoNix.frmDirectX AndAlso Not colBefore.Contains(oForm) Then
                                             oTimer.Stop()
                                             oFound = oForm
                                             If Not oSeen Is Nothing Then oSeen(oForm)
