@@ -100,18 +100,49 @@ Partial Public Class CTradePlanManager
 
     ''' <summary>A new template of one step that enters the plan's whole quantity at market (the short side mirrors the long).</summary>
     Friend Function NewTemplate(ByVal sTemplateName As String, ByRef sError As String) As Boolean
-        Dim oTemplate As ITradePlanTemplate = EmptyTemplate()
-        Dim oCondition As New CTradeCondition With {.ConditionType = ITradeCondition.enuConditionType.enuOrder}
-        Dim oStep As New CTradeStep
         If mcolTemplates.ContainsKey(sTemplateName.Trim) Then
             sError = TL("The template '%1' already exists.", sTemplateName.Trim)
             Return False
         End If
-        oTemplate.TemplateName = sTemplateName.Trim
-        oCondition.Orders.Add(New CTradePlanOrder With {.OrderAction = IOrder.enuOrderAction.enuBuy, .OrderType = IOrder.enuOrderType.enuMarket, .QuantityPercent = 100})
-        oStep.Conditions.Add(oCondition)
+        Return SaveTemplate(OneStepTemplate(sTemplateName.Trim, ITradePlanTemplate.enuTemplateTarget.enuStocksFutures), sError)
+    End Function
+
+    Private Function OneStepTemplate(ByVal sTemplateName As String, ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) As ITradePlanTemplate
+        Dim oTemplate As ITradePlanTemplate = EmptyTemplate()
+        Dim oStep As New CTradeStep
+        oTemplate.TemplateName = sTemplateName
+        oTemplate.Target = nTarget
+        oStep.Conditions.Add(frmTradePlanEditor.NewOrderCondition(IOrder.enuOrderAction.enuBuy))
         oTemplate.LongPlan.AddTradeStep(oStep)
-        Return SaveTemplate(oTemplate, sError)
+        Return oTemplate
+    End Function
+
+    ''' <summary>The SDK's stops by name (the editor offers them).</summary>
+    Friend ReadOnly Property Stops() As SortedList
+        Get
+            Return mcolStops
+        End Get
+    End Property
+
+    Friend ReadOnly Property OTUtility() As IOTUtility
+        Get
+            Return moOTUtility
+        End Get
+    End Property
+
+    Friend Function StopNames() As List(Of String)
+        Dim colNames As New List(Of String)
+        If mcolStops IsNot Nothing Then
+            For Each sName As String In mcolStops.Keys
+                colNames.Add(sName)
+            Next
+        End If
+        Return colNames
+    End Function
+
+    Friend Function CreateStop(ByVal sName As String) As CStopBase
+        If mcolStops Is Nothing OrElse moOTUtility Is Nothing OrElse Not mcolStops.ContainsKey(sName) Then Return Nothing
+        Return moOTUtility.CreateStop(CStr(mcolStops(sName)))
     End Function
 
     ''' <summary>Removes the template's file and takes it out of the cache.</summary>
@@ -558,37 +589,135 @@ Partial Public Class CTradePlanManager
 #End Region
 
 #Region "Windows and charts"
-    ' The trade plan and template editors, the option chain and finder and the drawing of plans on
-    ' charts are windows of other parts; no part of this program builds them, so these members do
-    ' nothing and answer that nothing was done.
     Public Function CreateTradePlan(ByVal oDP As CNSDPBase, ByVal nEntryRec As Integer, ByVal dEntryPrice As Double, ByVal nOrderAction As IOrder.enuOrderAction, ByVal sProfile As String, ByVal bDragging As Boolean, ByVal bAllowAutoTrade As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlan
         Return CreateTradePlanAuto(oDP, nEntryRec, dEntryPrice, sProfile, DefaultTemplate, "", nOrderAction, 0, False, sError)
     End Function
     Public Function CreateTradePlanFromChart(ByVal oDP As CNSDPBase, ByVal nEntryRec As Integer, ByVal dEntryPrice As Double, ByVal sProfile As String, ByVal oOrder As CTypePlaceOrderDetails, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlanFromChart
         Return CreateTradePlanAuto(oDP, nEntryRec, dEntryPrice, sProfile, DefaultTemplate, oOrder.sAccountName, oOrder.nOrderAction, oOrder.fQuantity, False, sError)
     End Function
+    ''' <summary>
+    ''' The order joins the chart's running plan as a condition of the step being worked that sends
+    ''' it at once (its stop and limit prices kept as offsets from the last price); the plan is
+    ''' worked at once.
+    ''' </summary>
     Public Function AddOrderToTradePlan(ByVal oDP As CNSDPBase, ByVal oOrder As CTypePlaceOrderDetails) As Boolean Implements ITradePlanManager.AddOrderToTradePlan
-        Return False
+        Dim oPlan As ITradePlan = ChartPlan(oDP)
+        If oPlan Is Nothing OrElse oPlan.CurrentStep < 0 OrElse oPlan.CurrentStep >= oPlan.Steps.Count Then Return False
+        Dim dPrice As Double = If(oOrder.dLastPrice <> 0, oOrder.dLastPrice, LastPrice(oPlan))
+        Dim oCondition As ITradeCondition = frmTradePlanEditor.NewOrderCondition(oOrder.nOrderAction)
+        With oCondition.Orders(0)
+            .OrderType = oOrder.nOrderType
+            .OrderTIF = oOrder.nOrderTIF
+            .OrderRoute = oOrder.sOrderRoute
+            .QuantityPercent = 0
+            .Quantity = oOrder.fQuantity
+            .StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitPoints
+            .LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitPoints
+            .StopOffset = Math.Abs(oOrder.dStopPrice - dPrice)
+            .StopOffsetDirection = If(oOrder.dStopPrice >= dPrice, IOrder.enuOffsetDirection.enuAboveClose, IOrder.enuOffsetDirection.enuBelowClose)
+            .LimitOffset = Math.Abs(oOrder.dLimitPrice - dPrice)
+            .LimitOffsetDirection = If(oOrder.dLimitPrice >= dPrice, IOrder.enuOffsetDirection.enuAboveClose, IOrder.enuOffsetDirection.enuBelowClose)
+        End With
+        oCondition.NextStep = oPlan.CurrentStep + 1
+        If oCondition.NextStep >= oPlan.Steps.Count Then oCondition.NextStep = -1
+        oPlan.Steps(oPlan.CurrentStep).Conditions.Add(oCondition)
+        ProcessPlan(oPlan, dPrice)
+        Return True
     End Function
+
+    ''' <summary>The open editor and what it edits: a symbol's key for a running plan, "" for a template.</summary>
+    Private Shared mfrmEditor As frmTradePlanEditor
+    Private Shared msEditKey As String = ""
+
+    Private Function RunEditor(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal bEntryType As Boolean, ByVal sOriginalName As String, ByVal sCaption As String, ByVal bReadOnly As Boolean, ByVal sEditKey As String) As Boolean
+        UpdateSDKCollections()
+        mfrmEditor = New frmTradePlanEditor
+        msEditKey = sEditKey
+        Try
+            Return mfrmEditor.Edit(Me, oTemplate, nEntryType, bEntryType, sOriginalName, sCaption, bReadOnly)
+        Finally
+            mfrmEditor.Dispose()
+            mfrmEditor = Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The editor on a template the manager keeps (sOriginalName "" for a new one); on OK it is
+    ''' saved, and a renamed template leaves its old file (and stays the default if it was).
+    ''' </summary>
+    Private Function EditAndSave(ByVal oTemplate As ITradePlanTemplate, ByVal sOriginalName As String, ByVal bFulcrum As Boolean, ByRef sError As String) As Boolean
+        Dim nEntry As ITradePlan.enuEntryType
+        Dim bDefault As Boolean = sOriginalName.Length > 0 AndAlso String.Equals(DefaultTemplate, sOriginalName, StringComparison.OrdinalIgnoreCase)
+        If Not RunEditor(oTemplate, nEntry, False, sOriginalName, If(bFulcrum, TL("Fulcrum Trade Plan Template"), TL("Trade Plan Template")), False, "") Then Return False
+        If Not SaveTemplate(oTemplate, sError) Then Return False
+        If sOriginalName.Length > 0 AndAlso Not String.Equals(sOriginalName, oTemplate.TemplateName, StringComparison.OrdinalIgnoreCase) Then
+            DeleteTemplate(sOriginalName)
+            If bDefault Then SetDefaultTemplate(oTemplate.TemplateName)
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The running plan of the chart's symbol in the account, in the editor (bAddStop first gives
+    ''' its current step a stop condition that closes the position); on OK the plan takes the
+    ''' edited steps, keeps what was already sent and filled, and is worked at dCurrentPrice.
+    ''' </summary>
     Public Function EditTradePlan(ByVal sAccount As String, ByVal oDP As CNSDPBase, ByVal dCurrentPrice As Double, ByVal bAddStop As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTradePlan
-        sError = TL("The trade plan editor is not available.")
-        Return False
+        Dim oPlan As ITradePlan
+        Dim oTemplate As ITradePlanTemplate = EmptyTemplate()
+        Dim nEntry As ITradePlan.enuEntryType
+        If oDP Is Nothing Then Return False
+        oPlan = ActiveTradePlan(If(String.IsNullOrEmpty(sAccount) AndAlso moBroker IsNot Nothing AndAlso moBroker.DefaultAccount IsNot Nothing, moBroker.DefaultAccount.AccountName, sAccount), oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+        If oPlan Is Nothing Then
+            sError = TL("'%1' has no active trade plan.", oDP.Symbol)
+            Return False
+        End If
+        oTemplate.TemplateName = oPlan.TradePlanBase
+        oTemplate.LongPlan = CloneTradePlan(oPlan)
+        If bAddStop AndAlso StopNames.Count > 0 Then
+            Dim oCondition As ITradeCondition = frmTradePlanEditor.NewOrderCondition(If(oPlan.LongSide, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover))
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth
+            oCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop
+            oCondition.Stop = CreateStop(StopNames(0))
+            oTemplate.LongPlan.Steps(oPlan.CurrentStep).Conditions.Add(oCondition)
+        End If
+        If Not RunEditor(oTemplate, nEntry, False, Nothing, TL("Trade Plan - %1", oDP.Symbol), False, Key(oPlan)) Then Return False
+        oPlan.Steps.Clear()
+        oPlan.Steps.AddRange(oTemplate.LongPlan.Steps)
+        oPlan.IdentifyLegs()
+        ProcessPlan(oPlan, If(dCurrentPrice <> 0, dCurrentPrice, LastPrice(oPlan)))
+        Return True
     End Function
+    ''' <summary>A new template of the target in the editor, saved under the name given there.</summary>
     Public Function CreateTemplate(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTemplate
-        sError = TL("The trade plan editor is not available.")
-        Return False
+        Return EditAndSave(OneStepTemplate("", nTarget), "", False, sError)
     End Function
+    ''' <summary>The named template in the editor, saved on OK.</summary>
     Public Function EditTemplate(ByVal sTemplate As String, ByVal bFulcrum As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTemplate
-        sError = TL("The trade plan editor is not available.")
-        Return False
+        Dim oTemplate As ITradePlanTemplate = TradePlanTemplate(sTemplate)
+        If oTemplate Is Nothing Then
+            sError = TL("The trade plan template '%1' does not exist.", sTemplate)
+            Return False
+        End If
+        Return EditAndSave(oTemplate, oTemplate.TemplateName, bFulcrum, sError)
     End Function
+    ''' <summary>The caller's template in the editor; on OK oTemplate is the edited copy (nothing is saved).</summary>
     Public Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByVal bFulcrum As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
-        Return False
+        Dim nEntry As ITradePlan.enuEntryType
+        Return EditCopy(oTemplate, nEntry, False, TL("Trade Plan Template"), False)
     End Function
+    ''' <summary>A strategy block's template and the sides it enters, in the editor (a read-only block's can't be changed).</summary>
     Public Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal sStrategyName As String, ByVal bFulcrum As Boolean, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
-        Return False
+        Return EditCopy(oTemplate, nEntryType, True, TL("Trade Plan - %1", sStrategyName), bBlockReadOnly)
     End Function
-    ''' <summary>The templates' window: the templates listed, a new one made, one deleted or made the default.</summary>
+    ''' <summary>A copy of the template (a new one of one step for none) in the editor; on OK oTemplate becomes the copy.</summary>
+    Private Function EditCopy(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal bEntryType As Boolean, ByVal sCaption As String, ByVal bReadOnly As Boolean) As Boolean
+        Dim oEdited As ITradePlanTemplate = If(oTemplate Is Nothing, OneStepTemplate("", ITradePlanTemplate.enuTemplateTarget.enuStocksFutures), CloneTemplate(oTemplate))
+        If Not RunEditor(oEdited, nEntryType, bEntryType, Nothing, sCaption, bReadOnly, "") Then Return False
+        oTemplate = oEdited
+        Return True
+    End Function
+    ''' <summary>The templates' window: the templates listed, a new one made, one edited, deleted or made the default.</summary>
     Public Function ManageTemplates(ByVal bModal As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.ManageTemplates
         Dim oWindow As New frmTradePlanTemplates
         oWindow.Initialize(Me)
@@ -600,11 +729,34 @@ Partial Public Class CTradePlanManager
         End If
         Return True
     End Function
+    ''' <summary>Closes the editor of the symbol's running plan, when open (its changes are dropped).</summary>
     Public Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements ITradePlanManager.CloseEditSession
+        If mfrmEditor IsNot Nothing AndAlso msEditKey.Length > 0 AndAlso msEditKey.EndsWith(";" & sSymbol & ";" & sCountry & ";" & sExchange & ";" & CInt(nSymbolType), StringComparison.OrdinalIgnoreCase) Then mfrmEditor.Close()
     End Sub
+    ''' <summary>Closes the open editor, whatever it edits (its changes are dropped).</summary>
     Public Sub CloseAnyEditSession() Implements ITradePlanManager.CloseAnyEditSession
+        If mfrmEditor IsNot Nothing Then mfrmEditor.Close()
     End Sub
+    ''' <summary>The stop of a condition of the chart's plan: its name, parameters and level now.</summary>
     Public Sub ShowStopDetails(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nStopIndex As Integer) Implements ITradePlanManager.ShowStopDetails
+        Dim oPlan As ITradePlan = ChartPlan(oDP)
+        If oPlan Is Nothing OrElse nStep < 0 OrElse nStep >= oPlan.Steps.Count OrElse nStopIndex < 0 OrElse nStopIndex >= oPlan.Steps(nStep).Conditions.Count Then Exit Sub
+        Dim oCondition As ITradeCondition = oPlan.Steps(nStep).Conditions(nStopIndex)
+        Dim tInfo As ITradeCondition.TypeStopInfo = oCondition.StopInfo
+        Dim sText As String = TL("Step %1: %2", CStr(nStep + 1), oCondition.ConditionSummary)
+        For nIndex As Integer = 0 To tInfo.nNumParams - 1
+            sText &= vbNewLine & tInfo.asParamNames(nIndex) & " = " & CStr(tInfo.afParamValues(nIndex))
+        Next
+        Dim dLevel, dNext As Double
+        Dim fThreshold As Single
+        Dim nExitRec, nActiveBar As Integer
+        Dim bActive As Boolean
+        If oCondition.Stop IsNot Nothing AndAlso oDP.NumRec > 0 Then
+            oCondition.TestTickStop(oDP, If(moOTUtility Is Nothing, Nothing, moOTUtility.IndicatorLib), oPlan.LongSide, oDP.FindRecordByDate(oPlan.StartDate), oPlan.GetRecentOrderLevel(oPlan.UnderlyerLegID, oDP, oDP.NumRec - 1),
+                                    oDP.Close(oDP.NumRec - 1), Nothing, Nothing, Nothing, nExitRec, dLevel, dNext, fThreshold, bActive, nActiveBar)
+            sText &= vbNewLine & TL("Stop level: %1", dLevel.ToString("0.00##"))
+        End If
+        MessageBox.Show(sText, TL("Stop Details"), MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
     ''' <summary>This engine writes no script files, so there is none to clear.</summary>
     Public Sub ClearVBAFolder() Implements ITradePlanManager.ClearVBAFolder

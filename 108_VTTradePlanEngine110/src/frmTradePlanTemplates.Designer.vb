@@ -27,6 +27,7 @@ Partial Class frmTradePlanTemplates
         Me.lblName = New System.Windows.Forms.Label
         Me.txtName = New System.Windows.Forms.TextBox
         Me.cmdNew = New System.Windows.Forms.Button
+        Me.cmdEdit = New System.Windows.Forms.Button
         Me.cmdDelete = New System.Windows.Forms.Button
         Me.cmdDefault = New System.Windows.Forms.Button
         Me.cmdClose = New System.Windows.Forms.Button
@@ -68,18 +69,25 @@ Partial Class frmTradePlanTemplates
         Me.cmdNew.Size = New System.Drawing.Size(92, 24)
         Me.cmdNew.TabIndex = 2
         '
+        'cmdEdit
+        '
+        Me.cmdEdit.Location = New System.Drawing.Point(8, 248)
+        Me.cmdEdit.Name = "cmdEdit"
+        Me.cmdEdit.Size = New System.Drawing.Size(92, 24)
+        Me.cmdEdit.TabIndex = 3
+        '
         'cmdDelete
         '
-        Me.cmdDelete.Location = New System.Drawing.Point(8, 248)
+        Me.cmdDelete.Location = New System.Drawing.Point(106, 248)
         Me.cmdDelete.Name = "cmdDelete"
         Me.cmdDelete.Size = New System.Drawing.Size(92, 24)
         Me.cmdDelete.TabIndex = 3
         '
         'cmdDefault
         '
-        Me.cmdDefault.Location = New System.Drawing.Point(106, 248)
+        Me.cmdDefault.Location = New System.Drawing.Point(204, 248)
         Me.cmdDefault.Name = "cmdDefault"
-        Me.cmdDefault.Size = New System.Drawing.Size(110, 24)
+        Me.cmdDefault.Size = New System.Drawing.Size(92, 24)
         Me.cmdDefault.TabIndex = 4
         '
         'cmdClose
@@ -95,7 +103,7 @@ Partial Class frmTradePlanTemplates
         Me.AcceptButton = Me.cmdNew
         Me.CancelButton = Me.cmdClose
         Me.ClientSize = New System.Drawing.Size(400, 282)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lvwTemplates, Me.lblName, Me.txtName, Me.cmdNew, Me.cmdDelete, Me.cmdDefault, Me.cmdClose})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lvwTemplates, Me.lblName, Me.txtName, Me.cmdNew, Me.cmdEdit, Me.cmdDelete, Me.cmdDefault, Me.cmdClose})
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
@@ -114,6 +122,7 @@ Partial Class frmTradePlanTemplates
     Friend WithEvents lblName As System.Windows.Forms.Label
     Friend WithEvents txtName As System.Windows.Forms.TextBox
     Friend WithEvents cmdNew As System.Windows.Forms.Button
+    Friend WithEvents cmdEdit As System.Windows.Forms.Button
     Friend WithEvents cmdDelete As System.Windows.Forms.Button
     Friend WithEvents cmdDefault As System.Windows.Forms.Button
     Friend WithEvents cmdClose As System.Windows.Forms.Button

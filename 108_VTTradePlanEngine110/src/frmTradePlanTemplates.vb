@@ -3,8 +3,9 @@ Imports System.IO
 ''' <summary>
 ''' Edit > Trade Plans: the trade plan templates of the templates folder, with their target, the
 ''' steps of the long plan and which one is the default. A new template (one step entering the
-''' plan's quantity at market) is made under the name typed; the chosen one can be deleted or made
-''' the default that new plans, the throttle and the strategies' trade plans start from.
+''' plan's quantity at market) is made under the name typed; the chosen one can be edited (Edit or
+''' a double-click: the trade plan editor), deleted or made the default that new plans, the
+''' throttle and the strategies' trade plans start from.
 ''' </summary>
 Friend Class frmTradePlanTemplates
 
@@ -24,6 +25,7 @@ Friend Class frmTradePlanTemplates
         colDefault.Text = TL("Default")
         lblName.Text = TL("New name:")
         cmdNew.Text = TL("&New")
+        cmdEdit.Text = TL("&Edit...")
         cmdDelete.Text = TL("&Delete")
         cmdDefault.Text = TL("Make De&fault")
         cmdClose.Text = TL("&Close")
@@ -64,6 +66,7 @@ Friend Class frmTradePlanTemplates
     End Function
 
     Private Sub UpdateButtons()
+        cmdEdit.Enabled = SelectedTemplate().Length > 0
         cmdDelete.Enabled = SelectedTemplate().Length > 0
         cmdDefault.Enabled = SelectedTemplate().Length > 0
     End Sub
@@ -80,6 +83,16 @@ Friend Class frmTradePlanTemplates
         End If
         FillList(txtName.Text.Trim)
         txtName.Text = ""
+    End Sub
+
+    Private Sub cmdEdit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdEdit.Click, lvwTemplates.DoubleClick
+        Dim sError As String = ""
+        If SelectedTemplate().Length = 0 Then Exit Sub
+        If moManager.EditTemplate(SelectedTemplate(), False, sError) Then
+            FillList("")
+        ElseIf sError.Length > 0 Then
+            MessageBox.Show(Me, sError, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
     End Sub
 
     Private Sub cmdDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdDelete.Click
