@@ -399,6 +399,7 @@ Partial Public Class CChart
             End If
             mbGraphsLoaded = False
             If Not moPicture Is Nothing Then ReLoadGraphs()
+            DrawTradePlans(False, True)
             mbDirtyScale = True
             SetDirty("Initialize")
             RaiseEvent UpdateTitle(GetTitle())
@@ -500,7 +501,7 @@ Partial Public Class CChart
         End Try
     End Sub
 
-    ''' <summary>Plots the template's plottables again, each in the pane the template gives it.</summary>
+    ''' <summary>Plots the template's plottables again, each in the pane the template gives it, and the trade plan plot.</summary>
     Private Sub LoadTemplatePlots()
         Dim oPlots As New CPlotTemplateCollectionCore
         TerminatePlots()
@@ -519,6 +520,7 @@ Partial Public Class CChart
             End If
         Next
         oPlots.Dispose()
+        DrawTradePlans(False, True)
     End Sub
 
     ''' <summary>Writes the chart's plots into its template, and saves the template when asked.</summary>

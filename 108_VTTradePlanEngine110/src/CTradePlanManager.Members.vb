@@ -761,20 +761,11 @@ Partial Public Class CTradePlanManager
     ''' <summary>This engine writes no script files, so there is none to clear.</summary>
     Public Sub ClearVBAFolder() Implements ITradePlanManager.ClearVBAFolder
     End Sub
-    Public Sub DrawIntoBuffers(ByVal oDP As CNSDPBase, ByVal oPlot As CSystemPlotBase, ByVal sChartID As String) Implements ITradePlanManager.DrawIntoBuffers
-    End Sub
-    Public Sub DrawBuffers(ByVal sChartID As String) Implements ITradePlanManager.DrawBuffers
-    End Sub
-    Public Sub DestroyPlot(ByVal sChartID As String) Implements ITradePlanManager.DestroyPlot
-    End Sub
     Default Public ReadOnly Property GraphObject(ByVal sChartID As String) As CGraphBase Implements ITradePlanManager.GraphObject
         Get
             Return Nothing
         End Get
     End Property
-    Public Function ChevronAreaWidth(ByVal sChartID As String, ByVal oPicture As IOTPicture, ByVal oDP As CNSDPBase) As Integer Implements ITradePlanManager.ChevronAreaWidth
-        Return 0
-    End Function
     Public Sub DumpOptionChain(ByVal oDP As COTDPBase, ByVal sPath As String, ByVal dDate As Date) Implements ITradePlanManager.DumpOptionChain
     End Sub
     Public Sub ShowOptionChain(ByVal oDP As COTDPBase, ByVal bAddOptionToSelectedGroup As Boolean, ByVal sGroup As String, ByVal sName As String, ByRef oWindowinfo As IWindowInfo) Implements ITradePlanManager.ShowOptionChain

@@ -269,6 +269,8 @@ Partial Public Class CTradePlanManager
             moDataManager.NotifyTicks(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType, Me)
         End If
         ProcessPlan(oPlan, LastPrice(oPlan))
+        ' The symbol's charts draw the new plan.
+        If moOTUtility IsNot Nothing Then moOTUtility.RefreshChart(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType)
         Return True
     End Function
 #End Region

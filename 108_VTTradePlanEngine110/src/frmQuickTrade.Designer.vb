@@ -25,6 +25,8 @@ Partial Class frmQuickTrade
         Me.lblAccount = New System.Windows.Forms.Label
         Me.lblQuantity = New System.Windows.Forms.Label
         Me.txtQuantity = New System.Windows.Forms.TextBox
+        Me.lblTemplate = New System.Windows.Forms.Label
+        Me.cboTemplate = New System.Windows.Forms.ComboBox
         Me.cmdBuy = New System.Windows.Forms.Button
         Me.cmdSell = New System.Windows.Forms.Button
         Me.lblStatus = New System.Windows.Forms.Label
@@ -69,30 +71,44 @@ Partial Class frmQuickTrade
         Me.txtQuantity.TabIndex = 0
         Me.txtQuantity.Text = "100"
         '
+        'lblTemplate
+        '
+        Me.lblTemplate.Location = New System.Drawing.Point(8, 83)
+        Me.lblTemplate.Name = "lblTemplate"
+        Me.lblTemplate.Size = New System.Drawing.Size(70, 16)
+        '
+        'cboTemplate
+        '
+        Me.cboTemplate.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboTemplate.Location = New System.Drawing.Point(80, 80)
+        Me.cboTemplate.Name = "cboTemplate"
+        Me.cboTemplate.Size = New System.Drawing.Size(160, 21)
+        Me.cboTemplate.TabIndex = 1
+        '
         'cmdBuy
         '
-        Me.cmdBuy.Location = New System.Drawing.Point(8, 84)
+        Me.cmdBuy.Location = New System.Drawing.Point(8, 110)
         Me.cmdBuy.Name = "cmdBuy"
         Me.cmdBuy.Size = New System.Drawing.Size(112, 28)
-        Me.cmdBuy.TabIndex = 1
+        Me.cmdBuy.TabIndex = 2
         '
         'cmdSell
         '
-        Me.cmdSell.Location = New System.Drawing.Point(128, 84)
+        Me.cmdSell.Location = New System.Drawing.Point(128, 110)
         Me.cmdSell.Name = "cmdSell"
         Me.cmdSell.Size = New System.Drawing.Size(112, 28)
-        Me.cmdSell.TabIndex = 2
+        Me.cmdSell.TabIndex = 3
         '
         'lblStatus
         '
-        Me.lblStatus.Location = New System.Drawing.Point(8, 118)
+        Me.lblStatus.Location = New System.Drawing.Point(8, 144)
         Me.lblStatus.Name = "lblStatus"
         Me.lblStatus.Size = New System.Drawing.Size(232, 44)
         '
         'frmQuickTrade
         '
-        Me.ClientSize = New System.Drawing.Size(248, 168)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblSymbolCaption, Me.lblSymbol, Me.lblAccountCaption, Me.lblAccount, Me.lblQuantity, Me.txtQuantity, Me.cmdBuy, Me.cmdSell, Me.lblStatus})
+        Me.ClientSize = New System.Drawing.Size(248, 194)
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblSymbolCaption, Me.lblSymbol, Me.lblAccountCaption, Me.lblAccount, Me.lblQuantity, Me.txtQuantity, Me.lblTemplate, Me.cboTemplate, Me.cmdBuy, Me.cmdSell, Me.lblStatus})
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.MaximizeBox = False
         Me.MinimizeBox = False
@@ -109,6 +125,8 @@ Partial Class frmQuickTrade
     Friend WithEvents lblAccount As System.Windows.Forms.Label
     Friend WithEvents lblQuantity As System.Windows.Forms.Label
     Friend WithEvents txtQuantity As System.Windows.Forms.TextBox
+    Friend WithEvents lblTemplate As System.Windows.Forms.Label
+    Friend WithEvents cboTemplate As System.Windows.Forms.ComboBox
     Friend WithEvents cmdBuy As System.Windows.Forms.Button
     Friend WithEvents cmdSell As System.Windows.Forms.Button
     Friend WithEvents lblStatus As System.Windows.Forms.Label

@@ -2,8 +2,10 @@ Imports System.IO
 
 ''' <summary>
 ''' View > Quick Trade: a market order on the active chart's symbol, bought or sold in the default
-''' account of the default broker (the one of the current mode). A click on another chart moves
-''' the window to that chart's symbol (UpdateQuickTrade).
+''' account of the default broker (the one of the current mode); with a trade plan template chosen,
+''' the order is the entry of a plan made from it (a buy enters its long plan, a sell its short
+''' plan), which then places its further steps' orders. A click on another chart moves the window
+''' to that chart's symbol (UpdateQuickTrade).
 ''' </summary>
 Friend Class frmQuickTrade
 
@@ -20,6 +22,7 @@ Friend Class frmQuickTrade
         lblSymbolCaption.Text = TL("Symbol:")
         lblAccountCaption.Text = TL("Account:")
         lblQuantity.Text = TL("Quantity:")
+        lblTemplate.Text = TL("Trade plan:")
         cmdBuy.Text = TL("&Buy at Market")
         cmdSell.Text = TL("&Sell at Market")
     End Sub
@@ -35,6 +38,12 @@ Friend Class frmQuickTrade
         Else
             lblAccount.Text = oBroker.DefaultAccount.AccountName & " (" & oBroker.Broker & ")"
         End If
+        ' The templates, the default chosen when the window opens.
+        Dim sChosen As String = If(cboTemplate.SelectedIndex > 0, CStr(cboTemplate.SelectedItem), If(cboTemplate.Items.Count = 0 AndAlso oBroker IsNot Nothing, oBroker.TradePlanManager.DefaultTemplate, ""))
+        cboTemplate.Items.Clear()
+        cboTemplate.Items.Add(TL("(none)"))
+        If oBroker IsNot Nothing Then cboTemplate.Items.AddRange(oBroker.TradePlanManager.TemplateNames.ToArray)
+        cboTemplate.SelectedIndex = Math.Max(cboTemplate.Items.IndexOf(sChosen), 0)
     End Sub
 
     Private Shared Function DefaultBroker() As IBrokerClient
@@ -68,11 +77,25 @@ Friend Class frmQuickTrade
         oDetails.sOrderRoute = COrderUtils.DefaultRoute
         oDetails.fQuantity = fQuantity
         If moDP.NumRec > 0 Then oDetails.dLastPrice = moDP.Close(moDP.NumRec - 1)
+        If cboTemplate.SelectedIndex > 0 Then
+            PlacePlan(oBroker, CStr(cboTemplate.SelectedItem), If(nAction = IOrder.enuOrderAction.enuBuy, nAction, IOrder.enuOrderAction.enuSellShort), oDetails)
+            Exit Sub
+        End If
         ' The broker hands back the order's token, or on failure the reason in its place.
         If oBroker.PlaceOrder(oDetails, sToken, Nothing) Then
             lblStatus.Text = TL("Order placed: %1 %2 %3 in %4.", If(nAction = IOrder.enuOrderAction.enuBuy, TL("buy"), TL("sell")), CStr(fQuantity), moDP.Symbol, oDetails.sAccountName)
         Else
             lblStatus.Text = TL("The order was not placed: %1", sToken)
+        End If
+    End Sub
+
+    ''' <summary>A plan from the template on the chart's symbol, started at once: its first step sends the entry.</summary>
+    Private Sub PlacePlan(ByVal oBroker As IBrokerClient, ByVal sTemplate As String, ByVal nAction As IOrder.enuOrderAction, ByVal oDetails As CTypePlaceOrderDetails)
+        Dim sError As String = ""
+        If oBroker.TradePlanManager.CreateTradePlanAuto(moDP, moDP.NumRec - 1, oDetails.dLastPrice, "", sTemplate, oDetails.sAccountName, nAction, oDetails.fQuantity, False, sError) Then
+            lblStatus.Text = TL("Trade plan '%1' started: %2 %3 %4 in %5.", sTemplate, If(nAction = IOrder.enuOrderAction.enuBuy, TL("buy"), TL("sell short")), CStr(oDetails.fQuantity), moDP.Symbol, oDetails.sAccountName)
+        Else
+            lblStatus.Text = TL("The trade plan was not started: %1", sError)
         End If
     End Sub
 
