@@ -513,7 +513,6 @@ Partial Public Class CTradePlanManager
     Public Sub SubmitPrivoTraTrades(ByVal colTrades As SortedList(Of String, TypeThrottleTrade), ByVal bCloseTrades As Boolean, ByVal sTradePlan As String, ByVal bUseCustomThrottleID As Boolean) Implements ITradePlanManager.SubmitPrivoTraTrades
         Dim sError As String = ""
         Dim sKey As String
-        Dim oPlan As ITradePlan
         If moBroker Is Nothing OrElse colTrades Is Nothing Then Exit Sub
         For Each tTrade As TypeThrottleTrade In colTrades.Values
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
@@ -525,27 +524,8 @@ Partial Public Class CTradePlanManager
                     SyvaNo.CLogUtils.LogIt(TL("The throttle trade on '%1' could not be closed: %2", tTrade.oSymbol.sSymbol, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                 End If
             ElseIf tTrade.nQuantity > 0 Then
-                Dim nAction As IOrder.enuOrderAction = If(tTrade.bLong, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort)
                 Dim sTemplate As String = If(String.IsNullOrEmpty(tTrade.sTradePlan), sTradePlan, tTrade.sTradePlan)
-                Dim bPlaced As Boolean
-                If Not String.IsNullOrEmpty(sTemplate) AndAlso mcolTemplates.ContainsKey(sTemplate) Then
-                    oPlan = PlanFromTemplate(sTemplate, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType, tTrade.nPeriodicity, tTrade.nCompression, nAction, tTrade.nQuantity, sError)
-                    bPlaced = oPlan IsNot Nothing AndAlso StartPlan(oPlan)
-                Else
-                    Dim oDetails As New CTypePlaceOrderDetails
-                    oDetails.sAccountName = tTrade.sAccount
-                    oDetails.sSymbol = tTrade.oSymbol.sSymbol
-                    oDetails.nSymbolType = tTrade.oSymbol.nSymbolType
-                    oDetails.nPeriodicity = tTrade.nPeriodicity
-                    oDetails.nCompression = tTrade.nCompression
-                    oDetails.nOrderAction = nAction
-                    oDetails.nOrderType = IOrder.enuOrderType.enuMarket
-                    oDetails.nOrderTIF = IOrder.enuTimeInForce.enuDay
-                    oDetails.sOrderRoute = COrderUtils.DefaultRoute
-                    oDetails.fQuantity = tTrade.nQuantity
-                    oDetails.dLastPrice = tTrade.dLastPrice
-                    bPlaced = moBroker.PlaceOrder(oDetails, sError, Nothing)
-                End If
+                Dim bPlaced As Boolean = PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuDay, sError)
                 If bPlaced Then
                     Dim tKept As TypeThrottleTrade = tTrade
                     If Not bUseCustomThrottleID OrElse String.IsNullOrEmpty(tKept.sThrottleID) Then tKept.sThrottleID = sTemplate
@@ -556,6 +536,58 @@ Partial Public Class CTradePlanManager
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' One trade of the throttle or of a basket: the entry of a plan from the template (when it
+    ''' exists) for the trade's quantity, else a market order good for nTIF; sError says why it was
+    ''' not placed.
+    ''' </summary>
+    Private Function PlaceTrade(ByVal tTrade As TypeThrottleTrade, ByVal sTemplate As String, ByVal nTIF As IOrder.enuTimeInForce, ByRef sError As String) As Boolean
+        Dim nAction As IOrder.enuOrderAction = If(tTrade.bLong, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort)
+        If Not String.IsNullOrEmpty(sTemplate) AndAlso mcolTemplates.ContainsKey(sTemplate) Then
+            Dim oPlan As ITradePlan = PlanFromTemplate(sTemplate, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType, tTrade.nPeriodicity, tTrade.nCompression, nAction, tTrade.nQuantity, sError)
+            Return oPlan IsNot Nothing AndAlso StartPlan(oPlan)
+        End If
+        Dim oDetails As New CTypePlaceOrderDetails
+        oDetails.sAccountName = tTrade.sAccount
+        oDetails.sSymbol = tTrade.oSymbol.sSymbol
+        oDetails.nSymbolType = tTrade.oSymbol.nSymbolType
+        oDetails.nPeriodicity = tTrade.nPeriodicity
+        oDetails.nCompression = tTrade.nCompression
+        oDetails.nOrderAction = nAction
+        oDetails.nOrderType = IOrder.enuOrderType.enuMarket
+        oDetails.nOrderTIF = nTIF
+        oDetails.sOrderRoute = COrderUtils.DefaultRoute
+        oDetails.fQuantity = tTrade.nQuantity
+        oDetails.dLastPrice = tTrade.dLastPrice
+        ' The broker hands back the order's token, or on failure the reason in its place.
+        Dim sToken As String = ""
+        If moBroker.PlaceOrder(oDetails, sToken, Nothing) Then Return True
+        sError = sToken
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The basket's trades (Trade Basket of the focus list): each symbol joins the basket before
+    ''' its trade is placed, so that its position is grouped with the basket; market orders stay
+    ''' until filled or the basket is closed. The number placed.
+    ''' </summary>
+    Friend Function TradeBasket(ByVal sBasket As String, ByVal colTrades As List(Of TypeThrottleTrade), ByVal sTemplate As String, ByRef sError As String) As Integer
+        Dim nPlaced As Integer
+        Dim sKey As String
+        If moBroker Is Nothing Then Return 0
+        For Each tTrade As TypeThrottleTrade In colTrades
+            sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
+            mcolBaskets(sKey) = sBasket
+            If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
+                nPlaced += 1
+            Else
+                mcolBaskets.Remove(sKey)
+                SyvaNo.CLogUtils.LogIt(TL("The basket trade on '%1' could not be placed: %2", tTrade.oSymbol.sSymbol, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
+            End If
+        Next
+        Return nPlaced
+    End Function
 
     ''' <summary>The choke stops of the throttle's trades are carried by the trades themselves.</summary>
     Public Sub SetChokeToPrivoTraTrades() Implements ITradePlanManager.SetChokeToPrivoTraTrades
@@ -570,21 +602,38 @@ Partial Public Class CTradePlanManager
         SubmitPrivoTraTrades(colClose, True, "", False)
     End Sub
 
-    ''' <summary>Closes the positions of one basket (or all) in the account.</summary>
+    ''' <summary>
+    ''' Closes one basket (or all) in the account: each symbol's unfilled orders are cancelled, its
+    ''' plan taken off and its position closed; a symbol leaves the basket once it holds no position.
+    ''' </summary>
     Public Sub CloseBasket(ByVal bAllBaskets As Boolean, ByVal sBasket As String, ByVal sAccount As String) Implements ITradePlanManager.CloseBasket
         Dim sError As String = ""
-        If moBroker Is Nothing OrElse moBroker.OpenPositionCollection Is Nothing Then Exit Sub
-        For Each oManager As IPositionManager In New List(Of IPositionManager)(moBroker.OpenPositionCollection.Positions)
-            Dim sKey As String = CTradePlanUtils.CreateKey(msBroker, oManager.AccountName, oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType)
-            If String.Equals(oManager.AccountName, sAccount, StringComparison.OrdinalIgnoreCase) AndAlso mcolBaskets.ContainsKey(sKey) AndAlso (bAllBaskets OrElse mcolBaskets(sKey) = sBasket) Then
-                UnapplyTradePlan(oManager.AccountName, oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType, sError)
-                If moBroker.CloseEntirePosition(oManager.AccountName, oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType, True, sError) Then mcolBaskets.Remove(sKey)
+        Dim asKey() As String
+        Dim nType As enuSymbolType
+        If moBroker Is Nothing Then Exit Sub
+        For Each oPair As KeyValuePair(Of String, String) In New List(Of KeyValuePair(Of String, String))(mcolBaskets)
+            ' The key as CTradePlanUtils.CreateKey makes it: broker;account;symbol;country;exchange;type.
+            asKey = oPair.Key.Split(";"c)
+            If String.Equals(asKey(1), sAccount, StringComparison.OrdinalIgnoreCase) AndAlso (bAllBaskets OrElse oPair.Value = sBasket) Then
+                nType = CType(CInt(asKey(5)), enuSymbolType)
+                moBroker.CancelOrders(asKey(1), asKey(2), asKey(3), asKey(4), nType, sError)
+                UnapplyTradePlan(asKey(1), asKey(2), asKey(3), asKey(4), nType, sError)
+                If moBroker.OpenPositionCollection Is Nothing OrElse moBroker.OpenPositionCollection.Position(asKey(1), asKey(2), asKey(3), asKey(4), nType) Is Nothing OrElse
+                   moBroker.CloseEntirePosition(asKey(1), asKey(2), asKey(3), asKey(4), nType, True, sError) Then mcolBaskets.Remove(oPair.Key)
             End If
         Next
     End Sub
 
+    ''' <summary>The broker's numbers of the orders the plans have sent (those that are numbers).</summary>
     Public Function TradeIDs() As List(Of Long) Implements ITradePlanManager.TradeIDs
-        Return New List(Of Long)
+        Dim colIDs As New List(Of Long)
+        Dim nID As Long
+        For Each oPlan As ITradePlan In mcolPlans.Values
+            For Each oOrder As ITradePlanOrder In CType(oPlan, CTradePlan).AllOrders
+                If oOrder.OrderSubmitted AndAlso Long.TryParse(oOrder.OrderNumber, nID) AndAlso Not colIDs.Contains(nID) Then colIDs.Add(nID)
+            Next
+        Next
+        Return colIDs
     End Function
 #End Region
 
@@ -820,7 +869,12 @@ Partial Public Class CTradePlanManager
     Public Sub UpdateQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.UpdateQuickTrade
         If mfrmQuickTrade IsNot Nothing AndAlso Not mfrmQuickTrade.IsDisposed AndAlso oDP IsNot Nothing Then mfrmQuickTrade.Initialize(oDP)
     End Sub
+    ''' <summary>The Trade Basket window on the group's symbols (the default broker trades them).</summary>
     Public Sub DisplayBasketUI(ByVal sGroup As String, ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByRef asName() As String) Implements ITradePlanManager.DisplayBasketUI
+        Using oWindow As New frmBasket
+            oWindow.Initialize(sGroup, asSymbol, asCountry, asExchange, anSymbolType, asName)
+            oWindow.ShowDialog()
+        End Using
     End Sub
 #End Region
 

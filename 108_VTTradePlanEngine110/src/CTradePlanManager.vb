@@ -278,13 +278,19 @@ Partial Public Class CTradePlanManager
 #Region "Running the plans"
     ''' <summary>The last trade of the plan's symbol, else the close of its last bar.</summary>
     Private Function LastPrice(ByVal oPlan As ITradePlan) As Double
+        Return SymbolPrice(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType, oPlan.Periodicity, oPlan.Compression)
+    End Function
+
+    ''' <summary>The last trade of a symbol, else the close of its last bar in the timeframe (daily by default).</summary>
+    Friend Function SymbolPrice(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType,
+                                Optional ByVal nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily, Optional ByVal nCompression As Short = 1) As Double
         Dim dTime As Date
         Dim dPrice As Double
         Dim oDP As CNSDPBase
         If moDataManager Is Nothing Then Return 0
-        dPrice = moDataManager.GetRTFieldValue(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType, enuField.enuFieldLast, True, dTime)
+        dPrice = moDataManager.GetRTFieldValue(sSymbol, sCountry, sExchange, nSymbolType, enuField.enuFieldLast, True, dTime)
         If dPrice <> 0 Then Return dPrice
-        oDP = PlanDP(oPlan)
+        oDP = moDataManager.GetDP(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
         If oDP IsNot Nothing AndAlso oDP.NumRec > 0 Then Return oDP.Close(oDP.NumRec - 1)
         Return 0
     End Function

@@ -1205,7 +1205,7 @@ Partial Public Class CVTMain
 
     Public Sub mnuPopupCloseBasketPositionsClick() Implements IVTMDIMain.mnuPopupCloseBasketPositionsClick
         Dim sGroup As String = SelectedGroup()
-        If Len(sGroup) > 0 Then goBrokerManager.GlobalTradePlanManager.CloseBasket(False, sGroup, goBrokerManager.DefaultBroker.DefaultAccount.AccountName)
+        If Len(sGroup) > 0 Then goBrokerManager.TradePlanManager.CloseBasket(False, sGroup, goBrokerManager.DefaultBroker.DefaultAccount.AccountName)
     End Sub
 
     Public Sub mnuPopupFindSymbolClick() Implements IVTMDIMain.mnuPopupFindSymbolClick
