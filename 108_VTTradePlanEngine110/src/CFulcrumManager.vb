@@ -1,8 +1,9 @@
 Imports System.Collections.Generic
 
 ''' <summary>
-''' The fulcrums of a broker's accounts, kept in the brokerage database's Fulcrums table. The
-''' chart editing and the fulcrum analysis belong to the chart and strategy parts that call them.
+''' The fulcrums of a broker's accounts, kept in the brokerage database's Fulcrums table: those
+''' drawn on charts, and the fulcrum of a strategy's Fulcrum block; their levels and cushions, and
+''' the analysis of a bar into a fulcrum's trade.
 ''' </summary>
 Public Class CFulcrumManager
     Implements IFulcrumManager
@@ -10,10 +11,13 @@ Public Class CFulcrumManager
     Private ReadOnly moBrokerageDB As DAO.Database
     Private ReadOnly msBroker As String
     Private ReadOnly mcolFulcrums As New SortedList
+    ''' <summary>The broker's trade plan manager: the fulcrums' templates and account.</summary>
+    Private ReadOnly moTradePlanManager As CTradePlanManager
 
-    Friend Sub New(ByVal oBrokerageDB As DAO.Database, ByVal sBroker As String)
+    Friend Sub New(ByVal oBrokerageDB As DAO.Database, ByVal sBroker As String, ByVal oTradePlanManager As CTradePlanManager)
         moBrokerageDB = oBrokerageDB
         msBroker = sBroker
+        moTradePlanManager = oTradePlanManager
         Load()
     End Sub
 
@@ -121,36 +125,261 @@ Public Class CFulcrumManager
         mfrmFulcrumList.Activate()
     End Sub
 
-    ' The chart editor and the fulcrum analysis are not part of this engine: the members below
-    ' answer that nothing was done.
-    Public Sub AddFulcrum(ByVal oGraph As IOTGraph, ByVal oSymbol As INSSymbol, ByVal oDP As CNSDPBase, ByVal dCreationDate As Date, ByVal sProfile As String) Implements IFulcrumManager.AddFulcrum
+#Region "Chart fulcrums"
+    ''' <summary>The fulcrum a chart's fulcrum drawing stands for (its tag is the fulcrum's ID).</summary>
+    Private Function GraphFulcrum(ByVal oGraph As IOTGraph) As IFulcrum
+        If oGraph Is Nothing Then Return Nothing
+        Dim nID As Integer = CInt(Val(oGraph.GetProperties(enuFulcrumProp.enuLinePropTag)))
+        If Not mcolFulcrums.ContainsKey(nID) Then Return Nothing
+        Return CType(mcolFulcrums(nID), IFulcrum)
+    End Function
+
+    ''' <summary>The drawing's two points and cushions into the fulcrum.</summary>
+    Private Shared Sub FromGraph(ByVal oGraph As IOTGraph, ByVal oFulcrum As IFulcrum)
+        With oFulcrum
+            .Date1 = CDate(oGraph.GetProperties(enuFulcrumProp.enuLinePropDate1))
+            .Date2 = CDate(oGraph.GetProperties(enuFulcrumProp.enuLinePropDate2))
+            .Price1 = CSng(oGraph.GetProperties(enuFulcrumProp.enuLinePropPrice1))
+            .Price2 = CSng(oGraph.GetProperties(enuFulcrumProp.enuLinePropPrice2))
+            .TradingCushionActive = CBool(oGraph.GetProperties(enuFulcrumProp.enuLinePropTradingCushionActive))
+            .TradingCushion = CSng(oGraph.GetProperties(enuFulcrumProp.enuLinePropTradingCushion))
+            .TradingCushionUnit = CType(CInt(oGraph.GetProperties(enuFulcrumProp.enuLinePropTradingCushionUnit)), IOrder.enuOffsetUnit)
+            .FulcrumCushionActive = CBool(oGraph.GetProperties(enuFulcrumProp.enuLinePropFulcrumCushionActive))
+            .FulcrumCushion = CSng(oGraph.GetProperties(enuFulcrumProp.enuLinePropFulcrumCushion))
+            .FulcrumCushionUnit = CType(CInt(oGraph.GetProperties(enuFulcrumProp.enuLinePropFulcrumCushionUnit)), IOrder.enuOffsetUnit)
+            .ATRPeriods = CInt(oGraph.GetProperties(enuFulcrumProp.enuLinePropATRPeriods))
+            .TradeCondition = CType(CInt(oGraph.GetProperties(enuFulcrumProp.enuLinePropTradeCondition)), IFulcrum.enuFulcrumTradeCondition)
+        End With
     End Sub
+
+    ''' <summary>
+    ''' A fulcrum drawn on a chart becomes the broker's fulcrum on the symbol: its points and
+    ''' cushions from the drawing, the default account and template, active from dCreationDate; it
+    ''' is stored and the drawing tagged with its ID.
+    ''' </summary>
+    Public Sub AddFulcrum(ByVal oGraph As IOTGraph, ByVal oSymbol As INSSymbol, ByVal oDP As CNSDPBase, ByVal dCreationDate As Date, ByVal sProfile As String) Implements IFulcrumManager.AddFulcrum
+        If oGraph Is Nothing OrElse oDP Is Nothing Then Exit Sub
+        Dim oFulcrum As IFulcrum = InitializeFulcrum()
+        With oFulcrum
+            .Symbol = oDP.Symbol
+            .Country = oDP.Country
+            .Exchange = oDP.Exchange
+            .SymbolType = oDP.SymbolType
+            .Periodicity = oDP.Periodicity
+            .Compression = oDP.Compression
+            .DateActivated = dCreationDate
+            .TradePlan = moTradePlanManager.DefaultTemplate
+            .AccountName = moTradePlanManager.DefaultAccountName
+        End With
+        FromGraph(oGraph, oFulcrum)
+        CalculateFulcrumLevels(oFulcrum, oDP, dCreationDate, oDP.FindRecordByDate(dCreationDate))
+        SaveFulcrum(oFulcrum)
+        oGraph.SetProperties(enuFulcrumProp.enuLinePropTag, oFulcrum.FulcrumID)
+    End Sub
+
+    ''' <summary>The chart's fulcrum editor is modal: nothing stays open to bring forward.</summary>
     Public Sub BringEditorToFront() Implements IFulcrumManager.BringEditorToFront
     End Sub
+
+    ''' <summary>A fulcrum drawing moved or changed: the fulcrum takes its points and cushions, and its levels anew.</summary>
     Public Function UpdateFulcrum(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements IFulcrumManager.UpdateFulcrum
-        Return False
+        Dim oFulcrum As IFulcrum = GraphFulcrum(oGraph)
+        If oFulcrum Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Return False
+        FromGraph(oGraph, oFulcrum)
+        CalculateFulcrumLevels(oFulcrum, oDP, oDP.Date(oDP.NumRec - 1), oDP.FindRecordByDate(oFulcrum.DateActivated))
+        SaveFulcrum(oFulcrum)
+        Return True
     End Function
+
+    ''' <summary>The fulcrum's state into its drawing: cushions, trade condition, activation and expiry.</summary>
+    Public Function UpdateGraph(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements IFulcrumManager.UpdateGraph
+        Dim oFulcrum As IFulcrum = GraphFulcrum(oGraph)
+        If oFulcrum Is Nothing Then Return False
+        With oFulcrum
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropTradingCushionActive, .TradingCushionActive)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropTradingCushion, .TradingCushion)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropTradingCushionUnit, CInt(.TradingCushionUnit))
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushionActive, .FulcrumCushionActive)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushion, .FulcrumCushion)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushionUnit, CInt(.FulcrumCushionUnit))
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropATRPeriods, .ATRPeriods)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropTradeCondition, CInt(.TradeCondition))
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropDateActivated, .DateActivated)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropDateExpired, .DateExpired)
+            oGraph.SetProperties(enuFulcrumProp.enuLinePropExpired, .State = IFulcrum.enuFulcrumState.enuExpired)
+        End With
+        Return True
+    End Function
+
+    ''' <summary>A chart's fulcrum in the settings window (with its quantity and template); stored on OK.</summary>
     Public Function EditFulcrum(ByVal nFulcrumID As Integer, ByVal oSymbol As INSSymbol, ByVal oDP As CNSDPBase, ByVal sProfile As String) As Boolean Implements IFulcrumManager.EditFulcrum
-        Return False
+        Dim sNone As String = ""
+        If Not mcolFulcrums.ContainsKey(nFulcrumID) Then Return False
+        Dim oFulcrum As IFulcrum = CType(mcolFulcrums(nFulcrumID), IFulcrum).Clone
+        Using oWindow As New frmFulcrumSettings
+            If Not oWindow.Edit(oFulcrum, TL("Fulcrum - %1", oFulcrum.Symbol), sNone, sNone, Nothing, moTradePlanManager.TemplateNames, False) Then Return False
+        End Using
+        If oDP IsNot Nothing AndAlso oDP.NumRec > 0 Then CalculateFulcrumLevels(oFulcrum, oDP, oDP.Date(oDP.NumRec - 1), oDP.FindRecordByDate(oFulcrum.DateActivated))
+        SaveFulcrum(oFulcrum)
+        Return True
     End Function
+
+    ''' <summary>
+    ''' The Fulcrum block's settings: the fulcrum, where its long and short fulcrums lie and the
+    ''' sides it enters, with its template in the trade plan editor (Trade Plan); True on OK.
+    ''' </summary>
     Public Function EditStrategyFulcrum(ByRef oFulcrum As IFulcrum, ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByRef sPositionLong As String, ByRef sPositionShort As String, ByVal sPath As String, ByVal sUniqueID As String, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements IFulcrumManager.EditStrategyFulcrum
-        Return False
+        Dim oEdited As IFulcrum = oFulcrum.Clone
+        Dim oPlan As ITradePlanTemplate = oTemplate
+        Dim nEntry As ITradePlan.enuEntryType = nEntryType
+        Dim fnEditPlan As Func(Of Boolean) = Function() moTradePlanManager.EditTemplate(oPlan, nEntry, IO.Path.GetFileNameWithoutExtension(sPath), True, delAddParam, bBlockReadOnly)
+        Using oWindow As New frmFulcrumSettings
+            If Not oWindow.Edit(oEdited, TL("Fulcrum - %1", IO.Path.GetFileNameWithoutExtension(sPath)), sPositionLong, sPositionShort, fnEditPlan, Nothing, bBlockReadOnly) Then Return False
+        End Using
+        oFulcrum = oEdited
+        oTemplate = oPlan
+        nEntryType = nEntry
+        Return True
     End Function
-    Public Function AnalyzeFulcrum(ByVal oFulcrum As IFulcrum, ByVal oDP As CNSDPBase, ByVal nActivatedRec As Integer, ByVal nCurrentRec As Integer, ByVal bStrategyBlock As Boolean, ByRef fOrderCushionLevel As Single) As IOrder.enuOrderAction Implements IFulcrumManager.AnalyzeFulcrum
-        Return IOrder.enuOrderAction.enuNoAction
-    End Function
-    Public Function CalculateFulcrumLevels(ByVal oFulcrum As IFulcrum, ByVal oDP As CNSDPBase, ByVal dCalcDate As Date, ByVal nActivatedRec As Integer) As Boolean Implements IFulcrumManager.CalculateFulcrumLevels
-        Return False
-    End Function
-    Public Sub EstablishFulcrumLevels(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal fPositionLong As Single, ByVal fPositionShort As Single, ByRef oFulcrum As IFulcrum) Implements IFulcrumManager.EstablishFulcrumLevels
+
+    ''' <summary>Writes the fulcrum (a new one gets the next ID): each column from the property of its name.</summary>
+    Private Sub SaveFulcrum(ByVal oFulcrum As IFulcrum)
+        Dim oRS As DAO.Recordset
+        If moBrokerageDB Is Nothing Then Exit Sub
+        If oFulcrum.FulcrumID > 0 Then DeleteFulcrum(oFulcrum.FulcrumID)
+        oRS = moBrokerageDB.OpenRecordset("Select * From [Fulcrums]", DAO.RecordsetTypeEnum.dbOpenDynaset)
+        oRS.AddNew()
+        For Each oField As DAO.Field In oRS.Fields
+            Dim oProperty = GetType(CFulcrum).GetProperty(oField.Name)
+            If oProperty IsNot Nothing AndAlso (oField.Name <> "FulcrumID" OrElse oFulcrum.FulcrumID > 0) Then
+                oField.Value = If(oProperty.PropertyType.IsEnum, CInt(oProperty.GetValue(oFulcrum, Nothing)), oProperty.GetValue(oFulcrum, Nothing))
+            End If
+        Next
+        oRS.Update()
+        oRS.Close()
+        If oFulcrum.FulcrumID = 0 Then
+            oRS = moBrokerageDB.OpenRecordset("Select Max([FulcrumID]) As [nID] From [Fulcrums]", DAO.RecordsetTypeEnum.dbOpenSnapshot)
+            oFulcrum.FulcrumID = CInt(oRS.Fields("nID").Value)
+            oRS.Close()
+        End If
+        mcolFulcrums(oFulcrum.FulcrumID) = oFulcrum
     End Sub
+#End Region
+
+#Region "Levels and analysis"
+    ''' <summary>A cushion in price: points, a percent of the level, ATRs at the bar, or pips.</summary>
+    Private Shared Function CushionAmount(ByVal fCushion As Single, ByVal nUnit As IOrder.enuOffsetUnit, ByVal fLevel As Single, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal nATRPeriods As Integer) As Single
+        Select Case nUnit
+            Case IOrder.enuOffsetUnit.enuOffsetUnitPercent : Return fLevel * fCushion / 100
+            Case IOrder.enuOffsetUnit.enuOffsetUnitATR : Return fCushion * AverageTrueRange(oDP, nRec, nATRPeriods)
+            Case IOrder.enuOffsetUnit.enuOffsetUnitPip : Return fCushion * 0.0001F
+            Case IOrder.enuOffsetUnit.enuOffsetUnitPoints : Return fCushion
+        End Select
+        Return 0
+    End Function
+
+    ''' <summary>The average true range of the nPeriods bars up to nRec.</summary>
+    Private Shared Function AverageTrueRange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal nPeriods As Integer) As Single
+        Dim dSum, dRange As Double
+        Dim nCount As Integer
+        If oDP Is Nothing OrElse nRec < 0 OrElse nRec >= oDP.NumRec Then Return 0
+        For nIndex As Integer = Math.Max(nRec - Math.Max(nPeriods, 1) + 1, 0) To nRec
+            dRange = oDP.High(nIndex) - oDP.Low(nIndex)
+            If nIndex > 0 Then dRange = Math.Max(dRange, Math.Max(Math.Abs(oDP.High(nIndex) - oDP.Close(nIndex - 1)), Math.Abs(oDP.Low(nIndex) - oDP.Close(nIndex - 1))))
+            dSum += dRange
+            nCount += 1
+        Next
+        Return CSng(dSum / nCount)
+    End Function
+
+    ''' <summary>
+    ''' The fulcrum's levels at the long and short positions on bar nRec (a position of 0 takes
+    ''' the other's): the fulcrum level (the short one for a fulcrum that trades shorts only), the
+    ''' zone the fulcrum cushion spans around the positions (a price in it arms the fulcrum), and
+    ''' the levels the trading cushion puts above the long position and below the short one (a
+    ''' price crossing them fires it).
+    ''' </summary>
+    Public Sub EstablishFulcrumLevels(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal fPositionLong As Single, ByVal fPositionShort As Single, ByRef oFulcrum As IFulcrum) Implements IFulcrumManager.EstablishFulcrumLevels
+        If fPositionLong <= 0 Then fPositionLong = fPositionShort
+        If fPositionShort <= 0 Then fPositionShort = fPositionLong
+        With oFulcrum
+            .FulcrumLevel = If(.TradeCondition = IFulcrum.enuFulcrumTradeCondition.enuShort, fPositionShort, fPositionLong)
+            Dim fFulcrumCushion As Single = If(.FulcrumCushionActive, CushionAmount(.FulcrumCushion, .FulcrumCushionUnit, .FulcrumLevel, oDP, nRec, .ATRPeriods), 0)
+            Dim fTradingCushion As Single = If(.TradingCushionActive, CushionAmount(.TradingCushion, .TradingCushionUnit, .FulcrumLevel, oDP, nRec, .ATRPeriods), 0)
+            .FulcrumUpperCushionLevel = Math.Max(fPositionLong, fPositionShort) + fFulcrumCushion
+            .FulcrumLowerCushionLevel = Math.Min(fPositionLong, fPositionShort) - fFulcrumCushion
+            .TradingUpperCushionLevel = fPositionLong + fTradingCushion
+            .TradingLowerCushionLevel = fPositionShort - fTradingCushion
+        End With
+    End Sub
+
+    ''' <summary>
+    ''' A chart fulcrum's levels on the bar of dCalcDate: the level of its line through its two
+    ''' points (Date1, Price1 and Date2, Price2) at that bar, with its cushions; False without the bar.
+    ''' </summary>
+    Public Function CalculateFulcrumLevels(ByVal oFulcrum As IFulcrum, ByVal oDP As CNSDPBase, ByVal dCalcDate As Date, ByVal nActivatedRec As Integer) As Boolean Implements IFulcrumManager.CalculateFulcrumLevels
+        Dim nRec, nRec1, nRec2 As Integer
+        Dim fLevel As Single
+        If oFulcrum Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Return False
+        nRec = oDP.FindRecordByDate(dCalcDate)
+        If nRec < 0 Then Return False
+        nRec1 = oDP.FindRecordByDate(oFulcrum.Date1)
+        nRec2 = oDP.FindRecordByDate(oFulcrum.Date2)
+        fLevel = oFulcrum.Price1
+        If nRec1 >= 0 AndAlso nRec2 > nRec1 Then fLevel = CSng(oFulcrum.Price1 + (oFulcrum.Price2 - oFulcrum.Price1) * (nRec - nRec1) / (nRec2 - nRec1))
+        EstablishFulcrumLevels(oDP, nRec, fLevel, fLevel, oFulcrum)
+        If Not oFulcrum.AlwaysActive AndAlso oFulcrum.PeriodsActive > 0 AndAlso nActivatedRec >= 0 Then oFulcrum.PeriodsRemaining = Math.Max(oFulcrum.PeriodsActive - (nRec - nActivatedRec), 0)
+        Return True
+    End Function
+
+    ''' <summary>True when bar nRec crosses the level by the rule: upwards from a close below it (or downwards from one above).</summary>
+    Private Shared Function Crosses(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal fLevel As Single, ByVal bUp As Boolean, ByVal nRule As IFulcrum.enuFulcrumTradeRule) As Boolean
+        Dim bCloses As Boolean = nRule = IFulcrum.enuFulcrumTradeRule.enuBarClosesThruLevel
+        If fLevel <= 0 Then Return False
+        If bUp Then Return oDP.Close(nRec - 1) < fLevel AndAlso If(bCloses, oDP.Close(nRec), oDP.High(nRec)) >= fLevel
+        Return oDP.Close(nRec - 1) > fLevel AndAlso If(bCloses, oDP.Close(nRec), oDP.Low(nRec)) <= fLevel
+    End Function
+
+    ''' <summary>
+    ''' The fulcrum on bar nCurrentRec, once past the bar it was activated on: a buy when a long
+    ''' fulcrum's price crosses up through its trading level, a short sale when a short one's
+    ''' crosses down through its own (fOrderCushionLevel is that level), else no action. A fulcrum
+    ''' not always active lapses PeriodsActive bars after its activation; one outside a strategy
+    ''' block is fired by its trade.
+    ''' </summary>
+    Public Function AnalyzeFulcrum(ByVal oFulcrum As IFulcrum, ByVal oDP As CNSDPBase, ByVal nActivatedRec As Integer, ByVal nCurrentRec As Integer, ByVal bStrategyBlock As Boolean, ByRef fOrderCushionLevel As Single) As IOrder.enuOrderAction Implements IFulcrumManager.AnalyzeFulcrum
+        Dim nAction As IOrder.enuOrderAction = IOrder.enuOrderAction.enuNoAction
+        If oFulcrum Is Nothing OrElse oDP Is Nothing OrElse nCurrentRec <= Math.Max(nActivatedRec, 0) OrElse nCurrentRec >= oDP.NumRec Then Return nAction
+        With oFulcrum
+            .DateLastAnalyzed = oDP.Date(nCurrentRec)
+            If Not .AlwaysActive AndAlso .PeriodsActive > 0 Then
+                .PeriodsRemaining = Math.Max(.PeriodsActive - (nCurrentRec - nActivatedRec), 0)
+                If .PeriodsRemaining = 0 Then
+                    .State = IFulcrum.enuFulcrumState.enuExpired
+                    .DateExpired = oDP.Date(nCurrentRec)
+                    Return nAction
+                End If
+            End If
+            Dim fLong As Single = If(.TradingUpperCushionLevel > 0, .TradingUpperCushionLevel, .FulcrumLevel)
+            Dim fShort As Single = If(.TradingLowerCushionLevel > 0, .TradingLowerCushionLevel, .FulcrumLevel)
+            If .TradeCondition <> IFulcrum.enuFulcrumTradeCondition.enuShort AndAlso Crosses(oDP, nCurrentRec, fLong, True, .TradeRule) Then
+                nAction = IOrder.enuOrderAction.enuBuy
+                fOrderCushionLevel = fLong
+            ElseIf .TradeCondition <> IFulcrum.enuFulcrumTradeCondition.enuLong AndAlso Crosses(oDP, nCurrentRec, fShort, False, .TradeRule) Then
+                nAction = IOrder.enuOrderAction.enuSellShort
+                fOrderCushionLevel = fShort
+            End If
+            If nAction <> IOrder.enuOrderAction.enuNoAction AndAlso Not bStrategyBlock Then .State = IFulcrum.enuFulcrumState.enuFired
+        End With
+        Return nAction
+    End Function
+#End Region
+
+    ''' <summary>The chart's fulcrum editor is modal: no session stays open.</summary>
     Public Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IFulcrumManager.CloseEditSession
     End Sub
     Public Sub CloseAnyEditSession() Implements IFulcrumManager.CloseAnyEditSession
     End Sub
-    Public Function UpdateGraph(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements IFulcrumManager.UpdateGraph
-        Return False
-    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mcolFulcrums.Clear()

@@ -364,10 +364,10 @@ Public Class CTradePlan
         Next
     End Sub
 
-    ''' <summary>Scales the option legs' quantities (a spread's ratio).</summary>
+    ''' <summary>Scales the orders on a spread's second symbol by the pair's weight (a spread's ratio).</summary>
     Public Sub ApplySpreadRatio(ByVal fRatio As Single) Implements ITradePlan.ApplySpreadRatio
         For Each oOrder As ITradePlanOrder In AllOrders()
-            If oOrder.OrderClass <> IOrder.enuOrderClass.enuStockFuture AndAlso Not oOrder.OrderSubmitted Then
+            If oOrder.OrderClass = IOrder.enuOrderClass.enuSpreadB AndAlso Not oOrder.OrderSubmitted Then
                 oOrder.Quantity *= fRatio
                 oOrder.QuantityPercent *= fRatio
             End If
@@ -404,7 +404,7 @@ Public Class CTradePlan
         Next
     End Sub
 
-    Private Shared Function Opposite(ByVal nAction As IOrder.enuOrderAction) As IOrder.enuOrderAction
+    Friend Shared Function Opposite(ByVal nAction As IOrder.enuOrderAction) As IOrder.enuOrderAction
         Select Case nAction
             Case IOrder.enuOrderAction.enuBuy : Return IOrder.enuOrderAction.enuSellShort
             Case IOrder.enuOrderAction.enuSellShort : Return IOrder.enuOrderAction.enuBuy

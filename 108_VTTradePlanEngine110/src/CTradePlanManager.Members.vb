@@ -117,6 +117,12 @@ Partial Public Class CTradePlanManager
         Return oTemplate
     End Function
 
+    ''' <summary>The broker's default account ("" without a broker or account).</summary>
+    Friend Function DefaultAccountName() As String
+        If moBroker Is Nothing OrElse moBroker.DefaultAccount Is Nothing Then Return ""
+        Return moBroker.DefaultAccount.AccountName
+    End Function
+
     ''' <summary>The SDK's stops by name (the editor offers them).</summary>
     Friend ReadOnly Property Stops() As SortedList
         Get
@@ -815,21 +821,6 @@ Partial Public Class CTradePlanManager
             Return Nothing
         End Get
     End Property
-    Public Sub DumpOptionChain(ByVal oDP As COTDPBase, ByVal sPath As String, ByVal dDate As Date) Implements ITradePlanManager.DumpOptionChain
-    End Sub
-    Public Sub ShowOptionChain(ByVal oDP As COTDPBase, ByVal bAddOptionToSelectedGroup As Boolean, ByVal sGroup As String, ByVal sName As String, ByRef oWindowinfo As IWindowInfo) Implements ITradePlanManager.ShowOptionChain
-    End Sub
-    Public Function ShowOptionFinder(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements ITradePlanManager.ShowOptionFinder
-        Return False
-    End Function
-    Public Function UpdateOptionFinder(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements ITradePlanManager.UpdateOptionFinder
-        Return False
-    End Function
-    Public Function FindOptionPlan(ByVal oTemplate As ITradePlanTemplate, ByVal oDP As COTDPBase, ByVal nRec As Integer, ByVal bLong As Boolean, ByVal fInitialQuantity As Single, ByVal bAutoTrade As Boolean, ByVal bUpdateOptionsData As Boolean) As ITradePlan Implements ITradePlanManager.FindOptionPlan
-        Return Nothing
-    End Function
-    Public Sub CreateSpreadPlan(ByVal oTradePlan As ITradePlan, ByVal bTemplateStyle As Boolean) Implements ITradePlanManager.CreateSpreadPlan
-    End Sub
     ''' <summary>
     ''' The program's one trade throttle (the "Throttle" PrivoTra method that 084 loaded), shared by
     ''' every manager: the menu shows it through the engine's default manager, and the throttle and

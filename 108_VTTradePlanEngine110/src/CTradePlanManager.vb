@@ -56,7 +56,7 @@ Partial Public Class CTradePlanManager
         End If
 
         UpdateSDKCollections()
-        moFulcrumManager = New CFulcrumManager(moBrokerageDB, msBroker)
+        moFulcrumManager = New CFulcrumManager(moBrokerageDB, msBroker, Me)
         CacheTemplates()
 
         If moBroker IsNot Nothing Then

@@ -1156,8 +1156,10 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupAddoptionGroupClick() Implements IVTMDIMain.mnuPopupAddoptionGroupClick
-        ' The selected symbol's option chain joins the focus list as a group.
-        mnuPopupViewOptionChainClick()
+        ' The active chart's symbol's option chain, whose options join the focus list as a group of their own.
+        If moActive Is Nothing OrElse moActive.Data Is Nothing Then Exit Sub
+        Dim oWindow As IWindowInfo = Nothing
+        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), False, TL("%1 Options", moActive.Symbol.sSymbol), moActive.Symbol.sName, oWindow)
     End Sub
 
     Public Sub mnuPopupAddToWatchListClick() Implements IVTMDIMain.mnuPopupAddToWatchListClick
@@ -1192,7 +1194,7 @@ Partial Public Class CVTMain
     Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
         If moActive Is Nothing OrElse moActive.Data Is Nothing Then Exit Sub
         Dim oWindow As IWindowInfo = Nothing
-        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), False, CType(goWorld, CWorld).SelectedGroup, moActive.Symbol.sName, oWindow)
+        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), True, CType(goWorld, CWorld).SelectedGroup, moActive.Symbol.sName, oWindow)
     End Sub
 
     Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
