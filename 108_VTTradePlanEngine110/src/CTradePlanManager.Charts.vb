@@ -1,9 +1,9 @@
 Imports System.Collections.Generic
 
 ''' <summary>
-''' The chart side of the trade plans: the running plan of a chart's symbol (in the broker's
-''' default account) drawn in the chart's trade plan plot, one labelled line a level from the bar
-''' the plan started on to the last bar, kept up to date as the plan moves.
+''' The chart side of the trade plans: the plan of a chart's symbol in the broker's default account
+''' (running, or completed until it is cleared) drawn in the chart's trade plan plot, one labelled
+''' line a level from the bar the plan started on to the last bar, kept up to date as it moves.
 ''' </summary>
 Partial Public Class CTradePlanManager
 
@@ -64,8 +64,14 @@ Partial Public Class CTradePlanManager
         colLevels.Add(New TypePlanLevel With {.fLevel = CSng(dLevel), .sLabel = sLabel & dLevel.ToString("0.00##"), .nColor = nColor})
     End Sub
 
+    ''' <summary>The plan of the data's symbol in the default account, running or completed.</summary>
+    Private Function DrawnPlan(ByVal oDP As CNSDPBase) As ITradePlan
+        If oDP Is Nothing OrElse moBroker Is Nothing OrElse moBroker.DefaultAccount Is Nothing Then Return Nothing
+        Return TradePlan(moBroker.DefaultAccount.AccountName, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+    End Function
+
     Private Function LevelsText(ByVal oDP As CNSDPBase) As String
-        Dim oPlan As ITradePlan = ChartPlan(oDP)
+        Dim oPlan As ITradePlan = DrawnPlan(oDP)
         If oPlan Is Nothing Then Return ""
         Return String.Join(";", PlanLevels(oPlan, oDP).ConvertAll(Function(t) t.sLabel))
     End Function
@@ -80,7 +86,7 @@ Partial Public Class CTradePlanManager
 
     Private Sub DrawPlan(ByVal oDrawing As CChartDrawing)
         Dim oDP As CNSDPBase = oDrawing.oDP
-        Dim oPlan As ITradePlan = ChartPlan(oDP)
+        Dim oPlan As ITradePlan = DrawnPlan(oDP)
         Dim nStart, nEnd As Integer
         oDrawing.sDrawn = ""
         If oPlan Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
@@ -114,7 +120,7 @@ Partial Public Class CTradePlanManager
 
     ''' <summary>The width the labels of the chart's plan take beside the price scale (0 without a plan).</summary>
     Public Function ChevronAreaWidth(ByVal sChartID As String, ByVal oPicture As IOTPicture, ByVal oDP As CNSDPBase) As Integer Implements ITradePlanManager.ChevronAreaWidth
-        Dim oPlan As ITradePlan = ChartPlan(oDP)
+        Dim oPlan As ITradePlan = DrawnPlan(oDP)
         Dim fWidth As Single
         If oPlan Is Nothing OrElse oPicture Is Nothing Then Return 0
         For Each tLevel As TypePlanLevel In PlanLevels(oPlan, oDP)

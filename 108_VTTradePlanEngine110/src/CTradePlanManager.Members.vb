@@ -763,7 +763,7 @@ Partial Public Class CTradePlanManager
     End Function
     ''' <summary>A strategy block's template and the sides it enters, in the editor (a read-only block's can't be changed).</summary>
     Public Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal sStrategyName As String, ByVal bFulcrum As Boolean, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
-        Return EditCopy(oTemplate, nEntryType, True, TL("Trade Plan - %1", sStrategyName), bBlockReadOnly)
+        Return EditCopy(oTemplate, nEntryType, True, If(String.IsNullOrEmpty(sStrategyName), TL("Trade Plan"), TL("Trade Plan - %1", sStrategyName)), bBlockReadOnly)
     End Function
     ''' <summary>A copy of the template (a new one of one step for none) in the editor; on OK oTemplate becomes the copy.</summary>
     Private Function EditCopy(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal bEntryType As Boolean, ByVal sCaption As String, ByVal bReadOnly As Boolean) As Boolean

@@ -11,15 +11,15 @@ Imports VTBrokerageEngine110
 ''' </summary>
 Public Class TradePlanWindowsTests
 
-    Private Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
+    Friend Shared Function Ctl(ByVal oForm As Form, ByVal sName As String) As Control
         Return oForm.Controls.Find(sName, True).Single()
     End Function
 
-    Private Shared Function OpenWindow(ByVal sName As String) As Form
+    Friend Shared Function OpenWindow(ByVal sName As String) As Form
         Return Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Name = sName AndAlso f.Visible)
     End Function
 
-    Private Shared Function Rows(ByVal oList As Control) As String()
+    Friend Shared Function Rows(ByVal oList As Control) As String()
         Return CType(oList, ListView).Items.Cast(Of ListViewItem)().Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text))).ToArray()
     End Function
 
