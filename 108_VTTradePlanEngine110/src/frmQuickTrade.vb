@@ -38,8 +38,8 @@ Friend Class frmQuickTrade
         Else
             lblAccount.Text = oBroker.DefaultAccount.AccountName & " (" & oBroker.Broker & ")"
         End If
-        ' The templates, the default chosen when the window opens.
-        Dim sChosen As String = If(cboTemplate.SelectedIndex > 0, CStr(cboTemplate.SelectedItem), If(cboTemplate.Items.Count = 0 AndAlso oBroker IsNot Nothing, oBroker.TradePlanManager.DefaultTemplate, ""))
+        ' The templates (none chosen when the window opens: a plain market order).
+        Dim sChosen As String = If(cboTemplate.SelectedIndex > 0, CStr(cboTemplate.SelectedItem), "")
         cboTemplate.Items.Clear()
         cboTemplate.Items.Add(TL("(none)"))
         If oBroker IsNot Nothing Then cboTemplate.Items.AddRange(oBroker.TradePlanManager.TemplateNames.ToArray)

@@ -99,10 +99,11 @@ Public Class TradePlanJobsTests
         Assert.Equal({5.0, 10.0}, {oStop.StopOffset, oLimit.LimitOffset})
         Assert.Equal({-1, -1}, {oPlan.Steps(1).Conditions(0).NextStep, oPlan.Steps(1).Conditions(1).NextStep})
 
-        ' View > Quick Trade with the template (the default) buys 100: the plan's entry.
+        ' View > Quick Trade with the template chosen buys 100: the plan's entry.
         oPlans.ShowQuickTrade(oChart)
         Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmQuickTrade")
-        Assert.Equal("Swing", Ctl(oWindow, "cboTemplate").Text)
+        Assert.Equal({"(none)", "Swing"}, CType(Ctl(oWindow, "cboTemplate"), ComboBox).Items.Cast(Of String).ToArray)
+        CType(Ctl(oWindow, "cboTemplate"), ComboBox).SelectedItem = "Swing"
         Ctl(oWindow, "txtQuantity").Text = "100"
         Click(oWindow, "cmdBuy")
         Assert.Equal("Trade plan 'Swing' started: buy 100 ACME in Practice.", Ctl(oWindow, "lblStatus").Text)
