@@ -389,7 +389,7 @@ Public Class frmOrderSetup
         If txtQuantity.Text.Length = 0 OrElse txtQuantity.Text.Trim(cSpace).Length = 0 Then
             MsgBox(TL("You must enter a quantity.  Please re-enter."), MsgBoxStyle.Information, TL("Invalid Quantity"))
             Return False
-        ElseIf Not IsNumeric(txtQuantity.Text) OrElse CSng(txtQuantity.Text) < 0 Then
+        ElseIf Not IsNumeric(txtQuantity.Text) OrElse CSng(txtQuantity.Text) <= 0 Then
             MsgBox(TL("The order quantity must be a positive numeric value.  Please re-enter."), MsgBoxStyle.Information, TL("Invalid Quantity"))
             Return False
         ElseIf Not mbNotification AndAlso Not mbVirtualBroker AndAlso Not CDate(txtDateTime.Text) <= dtNow Then

@@ -697,8 +697,10 @@ Partial Public Class CPaperClient
 			Else
 				AddOpenOrder(oOrder)
 				' The order goes into the open collection before processing, and the result of
-				' ProcessOrder becomes the result of the call.
-				Return ProcessOrder(oOrder, oDataPackage, nBarNum, dEntryTime)
+				' ProcessOrder becomes the result of the call; a refused order hands back its reason.
+				If ProcessOrder(oOrder, oDataPackage, nBarNum, dEntryTime) Then Return True
+				sOrderToken = oOrder.Message
+				Return False
 			End If
 
 			Return True

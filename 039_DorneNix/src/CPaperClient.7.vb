@@ -404,9 +404,9 @@ Partial Public Class CPaperClient
             Dim sErrorMsg As String
             oOrders = mcolOpenOrders.OrdersByAccount(sAccountName)
             For Each oOrder In oOrders
-                ' The user-cancel event is set before CancelOrder so the cancellation carries
-                ' that reason.
-                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled
+                ' The order is marked as asked to cancel; CancelOrder then cancels it and moves
+                ' it to the history.
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderPendingCancel
                 CancelOrder(oOrder.OrderNumber, sErrorMsg)
             Next oOrder
 
@@ -573,7 +573,7 @@ Partial Public Class CPaperClient
             If mcolOpenOrders.ContainsOrder(sOrderNumber) = True Then
                 oOrder = mcolOpenOrders.Order(sOrderNumber)
                 ' Only open orders can be cancelled. Unknown numbers are ignored.
-                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled
+                oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderPendingCancel
                 CancelOrder(sOrderNumber, sErrorMsg)
             End If
         Catch oEx As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
