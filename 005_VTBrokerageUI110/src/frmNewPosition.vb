@@ -450,7 +450,7 @@ Public Class frmNewPosition
     End Sub
 
     ''' <summary>
-    ''' Uses mConnExchange, which must be open before Initialize for a new paper position; Dispose
+    ''' Uses mConnExchange, opened here on first use for a new paper position; Dispose
     ''' closes it.
     ''' </summary>
     Private Sub InitializeCountry()
@@ -458,6 +458,12 @@ Public Class frmNewPosition
         Dim sSQL As String
         Dim nRow As Integer
         Dim drc As DataRowCollection
+
+        ' The exchanges' database is opened on first use (the form's Dispose closes it).
+        If mConnExchange Is Nothing Then
+            mConnExchange = New CADOConnection
+            mConnExchange.Open(CADOConnection.FormatDSNJET(goGlobals.SymbolDir & "\ExchangeInfo.otd"))
+        End If
 
         'Get the distinct list of country entries from ExchangeInfo table
         sSQL = "SELECT DISTINCT COUNTRY FROM ExchangeInfo ORDER BY Country ASC"

@@ -519,8 +519,9 @@ Public Class CVTAlert
             If mbFired Then Return Nothing
             If moRTData Is Nothing Then Return Nothing
             If mnMode <> nMode Then Return Nothing
-            'nb. All other alert checking is done by the alert manager
-            If mbTrendLine = False Then Return Nothing
+            'nb. All other alert checking is done by the alert manager: here trend lines and
+            ' the price fields' alerts (a fixed limit), there the signal, pattern and indicator ones.
+            If mbTrendLine = False AndAlso mnRTField <= 0 Then Return Nothing
             ' An unknown periodicity, or a trade time outside the session, never fires.
             If VelnoMex.CProfile.PeriodExists(mnPeriodicity, mnCompression) = False Then Return False
             If moRTData.DP(mnPeriodicity, mnCompression).TradePeriodPC.InSession(dTradeTime) = False Then Return False
@@ -537,7 +538,7 @@ Public Class CVTAlert
                     mfLastLimit = fPriceLimit
                     If moAlertManager IsNot Nothing Then moAlertManager.AlertFired(Me)
                 End If
-            Else
+            ElseIf mbTrendLine Then
                 mfLastLimit = CalcTrendlineLimit(dTradeTime)
             End If
             'Check for trigger
@@ -698,8 +699,9 @@ Public Class CVTAlert
         ' Ticks that are not trades are ignored.
         If bTrade = False Then Return
         If moRTData Is Nothing Then Return
-        ' The value checked is the NetChange field; a value of zero skips the tick.
-        fPrice = oRTData.GetRTFieldDouble(enuField.enuFieldNet)
+        ' The value checked is the last trade (a trend line's) or the alert's field; a value of
+        ' zero skips the tick.
+        fPrice = oRTData.GetRTFieldDouble(If(mbTrendLine, enuField.enuFieldLast, CAlertUtil.TranslateAlertToRTField(mnRTField)))
         If fPrice = 0 Then Return
         dDate = moRTData.GetRTFieldDate(ZenveLor.enuField.enuFieldTradeTime)
         ' Trade dates before 1990 are treated as unset. The last bar's date is used instead, or

@@ -367,8 +367,9 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         If bTrendline Then oAlert.EditTrendlineAlert(oRS.Fields("Date1").Value, oRS.Fields("Price1").Value, oRS.Fields("Date2").Value, oRS.Fields("Price2").Value, False, oRS.Fields("PriceAbove").Value, moDataManager)
         oAlert.DateCreated = oRS.Fields("CreationDate").Value
         oAlert.Mode = oRS.Fields("Mode").Value
-        ' NumBands is read before this line because LastLimit is applied only to banded alerts.
-        If oAlert.NumBands > 0 Then oAlert.Limit = oRS.Fields("LastLimit").Value
+        ' NumBands is read before this line because LastLimit is applied only to banded alerts
+        ' and to the fixed limits of alerts that are not trend lines.
+        If oAlert.NumBands > 0 OrElse Not bTrendline Then oAlert.Limit = oRS.Fields("LastLimit").Value
         oAlert.Fired = oRS.Fields("Fired").Value
         oAlert.FiredAt = oRS.Fields("FiredAt").Value
         oAlert.DateFired = oRS.Fields("DateFired").Value
@@ -910,11 +911,11 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
 
         If bAccepted Then
             oDialog.GetValues(oAlert)
-            ' IDs are handed out only after OK, so a cancelled dialog uses none. Only trendline
-            ' alerts are subscribed to data notifications here.
+            ' IDs are handed out only after OK, so a cancelled dialog uses none. Trendline and
+            ' price-field alerts are subscribed to data notifications here.
             mnAlertID = mnAlertID + 1
             oAlert.AlertID = mnAlertID
-            If oAlert.Trendline Then
+            If oAlert.Trendline OrElse oAlert.RTField > 0 Then
                 moDataManager.AddNotify(oAlert)
                 moDataManager.Notify(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, oAlert)
             End If

@@ -12,7 +12,7 @@ Imports VTProcess110
 Friend Class CFocusList
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
-    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice"}
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "Position"}
     Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
 
     Private ReadOnly moMain As CVTMain
@@ -74,6 +74,9 @@ Friend Class CFocusList
         Select Case sColumn
             Case "Name" : Return tSymbol.sName
             Case "Exchange" : Return tSymbol.sExchange
+            Case "Position"
+                Dim oPosition As IPosition = CVTMain.OpenPosition(tSymbol.sSymbol)
+                Return If(oPosition Is Nothing, String.Empty, CObj(oPosition.AggregateQuantity))
         End Select
         If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return String.Empty
         Dim nLast As Integer = oDP.NumRec - 1
@@ -121,7 +124,7 @@ Friend Class CFocusList
         CType(moMain, IVTMDIMain).ReplaceChart(CStr(moGrid.Rows(e.RowIndex).Cells("Symbol").Value), True, False)
     End Sub
 
-    ''' <summary>The right button: the columns' menu on a heading, the list's menu on a row (its group selected).</summary>
+    ''' <summary>The right button: the columns' menu on a heading, the positions' menu on a held position, the alerts' menu on a symbol with an alert, the list's menu on a row (its group selected).</summary>
     Private Sub moGrid_CellMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles moGrid.CellMouseClick, moGrid.ColumnHeaderMouseClick
         If e.Button <> MouseButtons.Right Then Exit Sub
         Dim oPopup As IVTMDIMainUIPopup = TryCast(moMain.UI, IVTMDIMainUIPopup)
@@ -129,10 +132,13 @@ Friend Class CFocusList
         If e.RowIndex < 0 Then
             If e.ColumnIndex >= 0 Then moMain.mcolFocusListColumnClicked = moGrid.Columns(e.ColumnIndex).Name
             oPopup.PopupColumnsMenu()
+        ElseIf e.ColumnIndex >= 0 AndAlso moGrid.Columns(e.ColumnIndex).Name = "Position" AndAlso Len(CStr(moGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).Value)) > 0 Then
+            moGrid.CurrentCell = moGrid.Rows(e.RowIndex).Cells(e.ColumnIndex)
+            oPopup.PopupPositionsMenu()
         Else
             moGrid.CurrentCell = moGrid.Rows(e.RowIndex).Cells(Math.Max(0, e.ColumnIndex))
             CType(goWorld, CWorld).SelectedGroup = If(e.ColumnIndex = 0, CStr(moGrid.Rows(e.RowIndex).Cells("Group").Value), String.Empty)
-            oPopup.PopupFLMenu()
+            If e.ColumnIndex = 0 OrElse Not moMain.PopupAlerts() Then oPopup.PopupFLMenu()
         End If
     End Sub
 End Class

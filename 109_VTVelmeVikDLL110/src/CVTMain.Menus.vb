@@ -125,10 +125,14 @@ Partial Public Class CVTMain
     End Sub
 
     Private Function SelectedPosition() As IPosition
-        Dim tSymbol As tSymbol = SelectedSymbol()
+        Return OpenPosition(SelectedSymbol().sSymbol)
+    End Function
+
+    ''' <summary>The default broker's open position in the symbol (Nothing when it holds none).</summary>
+    Friend Shared Function OpenPosition(ByVal sSymbol As String) As IPosition
         If goBrokerManager Is Nothing OrElse goBrokerManager.DefaultBroker Is Nothing Then Return Nothing
         For Each oPosition As IPosition In goBrokerManager.DefaultBroker.OpenPositionCollection.SubPositions
-            If String.Compare(oPosition.Symbol, tSymbol.sSymbol, True) = 0 Then Return oPosition
+            If String.Compare(oPosition.Symbol, sSymbol, True) = 0 Then Return oPosition
         Next
         Return Nothing
     End Function
@@ -137,9 +141,19 @@ Partial Public Class CVTMain
         Dim tSymbol As tSymbol = SelectedSymbol()
         If goAlertManager Is Nothing Then Return Nothing
         For Each oAlert As IAlert In Alerts()
-            If String.Compare(oAlert.Symbol, tSymbol.sSymbol, True) = 0 Then Return oAlert
+            If String.Compare(oAlert.Symbol, tSymbol.sSymbol, True) = 0 OrElse String.Compare(oAlert.Symbol, tSymbol.sGroup, True) = 0 Then Return oAlert
         Next
         Return Nothing
+    End Function
+
+    ''' <summary>The alerts' popup, shown when the focus list's symbol (or its group) has an alert.</summary>
+    Friend Function PopupAlerts() As Boolean
+        If goAlertManager Is Nothing OrElse SelectedAlert() Is Nothing Then Return False
+        Dim colFired As List(Of VTBrokerageEngine110.CVTAlert) = Alerts().Cast(Of VTBrokerageEngine110.CVTAlert)().Where(Function(a) a.Fired).ToList()
+        Dim bAcknowledged As Boolean = colFired.Any(Function(a) a.Acknowledged), bUnacknowledged As Boolean = colFired.Any(Function(a) Not a.Acknowledged)
+        Dim bWatchList As Boolean = AlertMgr().WatchList.Count > 0
+        CType(moUI, IVTMDIMainUIPopup).PopupAlertsMenu(True, True, True, bAcknowledged, bAcknowledged, bUnacknowledged, bUnacknowledged, bWatchList, bWatchList)
+        Return True
     End Function
 
     Private Function Alerts() As List(Of IAlert)
@@ -510,10 +524,11 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
+        ' The broker closes the position with an order (its trade plan is taken off first).
         Dim oPosition As IPosition = SelectedPosition()
         If oPosition Is Nothing Then Exit Sub
         Dim sError As String = String.Empty
-        goBrokerManager.GlobalTradePlanManager.CloseTradePlan(oPosition.AccountName, oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, True, sError)
+        If Not goBrokerManager.DefaultBroker.CloseSubPosition(oPosition, sError) Then MsgBox(sError, MsgBoxStyle.Exclamation)
     End Sub
 
     Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick

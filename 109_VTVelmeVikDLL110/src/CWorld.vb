@@ -253,9 +253,10 @@ Public Class CWorld
         moLaunch.Main.ActiveChart.Render()
     End Sub
 
-    ''' <summary>The symbol's position changed (the brokerage wrote it into the symbol's Pos field): the charts are drawn again.</summary>
+    ''' <summary>The symbol's position changed (the brokerage wrote it into the symbol's Pos field): the charts are drawn again, the focus list shows it.</summary>
     Public Sub SetPosition(ByVal sSymbol As String, ByVal nValue As Integer) Implements IWorld.SetPosition
         UpdateWorld(True)
+        If Not moLaunch.Main Is Nothing Then moLaunch.Main.RefreshFocusList()
     End Sub
 
     Public Sub SetindIcatorValue(ByVal sSymbol As String, ByVal sIndicator As String, ByVal fValue As Single) Implements IWorld.SetindIcatorValue

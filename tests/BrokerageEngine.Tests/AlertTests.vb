@@ -56,4 +56,46 @@ Public Class AlertTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    <Fact>
+    Public Sub APriceAlertMadeInTheAlertWindowFiresWhenATradeReachesItsLimit()
+        NewBrokerageDB()
+        NewProfileDB()
+        ' The profile's daily timeframe, which the alert window offers.
+        Dim oIni As New CIni(CDBUtils.BrokerageDBPath, "INI")
+        oIni.SaveData("Timeframes", "NumTimeframes", 1S)
+        oIni.SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.enuPeriodDaily))
+        oIni.SaveData("Timeframes", "BasePeriodicity_0", CInt(enuPeriodicity.enuPeriodDaily))
+        goGlobals.Utility = New CUtility
+        goGlobals.Utility.LoadAllTimeFrames(oIni)
+        Dim oMarket As New CMadeMarket(Date.Today, True)
+        oMarket.AddStock("AAPL", 100, 102, 104)
+        goIDataServer = MadeObject(Of IDataServer).Make("PCLoadedEx", True, "Period", New CPeriod(enuPeriodicity.enuPeriodDaily, 1, enuPeriodicity.enuPeriodDaily, 1, ""))
+        Dim oAlerts As IAlertManager = CType(Activator.CreateInstance(GetType(CVTAlertManager), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing,
+            New Object() {oMarket.DataManager, MadeObject(Of IAnalyzeManager).Make(), oMarket.Utility(enuMode.REAL_MODE)}, Nothing), CVTAlertManager)
+
+        ' A price alert on the last trade, as the chart's popup asks for it: the window opens on the
+        ' last price; the user sets 110, at or above, and OK.
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oForm As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmEditAlert")
+                                    If oForm Is Nothing Then Exit Sub
+                                    oTimer.Dispose()
+                                    Dim fnField = Function(sName As String) CType(oForm.GetType().GetField(sName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(oForm), Windows.Forms.Control)
+                                    fnField("txtLimit").Text = "110"
+                                    CType(oForm.AcceptButton, Windows.Forms.Button).PerformClick()
+                                End Sub
+        oTimer.Start()
+        Dim nAlertID As Integer
+        Assert.True(oAlerts.AddRegularAlert(oMarket.SymbolInfo("AAPL"), 104, True, nAlertID))
+        Dim oAlert As CVTAlert = CType(oAlerts, CVTAlertManager).GetAlert(1)
+        Assert.Equal(IAlertManager.enuAlertType.ALERT_rtLast, oAlert.RTField)
+
+        oMarket.DataManager.Tick("AAPL", 108, Now.AddSeconds(1))
+        Assert.False(oAlert.Fired)
+        oMarket.DataManager.Tick("AAPL", 110.25F, Now.AddSeconds(2))
+        Assert.True(oAlert.Fired)
+        Assert.Equal(110.25F, oAlert.FiredAt)
+        Assert.Equal("", ErrorLog())
+    End Sub
+
 End Class
