@@ -6,8 +6,9 @@
 // trader's logon on such a session is checked against the one trader it knows (the password's
 // SHA-512 hash, RSA encrypted by the client) and answered with the logon, the routes and the
 // account; a wrong login is rejected. New orders are acknowledged with an execution report and
-// held working (there is no market here to fill them); a cancel of a working order is answered
-// with a cancelled execution report, of an unknown order with an order cancel reject.
+// held working (there is no market here to fill them); a replace moves a working order to its new
+// client ID and acknowledges it again; a cancel of a working order is answered with a cancelled
+// execution report, of an unknown order (cancel or replace) with an order cancel reject.
 using System;
 using System.Collections.Generic;
 using System.Configuration;
@@ -159,6 +160,7 @@ namespace FixAcceptorStandIn
                     case "A": Logon(oMsg); break;
                     case "D": NewOrder(oMsg); break;
                     case "F": Cancel(oMsg); break;
+                    case "G": Replace(oMsg); break;
                 }
                 return true;
             }
@@ -241,6 +243,22 @@ namespace FixAcceptorStandIn
                     Send("9", "1=" + sAccount + SOH + "11=" + Get(oMsg, "11") + SOH + "41=" + sOrigID + SOH + "39=8" + SOH + "434=1" + SOH + "58=Unknown order." + SOH);
                 else
                     Send("8", Report(oMsg, Get(oMsg, "11"), sBrokerID, "2", "4", 0) + "41=" + sOrigID + SOH);
+            }
+
+            /// <summary>A working order replaced: it goes on under the new client ID, acknowledged again.</summary>
+            void Replace(Dictionary<string, string> oMsg)
+            {
+                string sAccount = Get(oMsg, "1"), sOrigID = Get(oMsg, "41"), sBrokerID = null;
+                lock (moServer.moLock)
+                    if (moServer.WorkingOrders.TryGetValue(sAccount, out var oOrders) && oOrders.TryGetValue(sOrigID, out sBrokerID))
+                    {
+                        oOrders.Remove(sOrigID);
+                        oOrders[Get(oMsg, "11")] = sBrokerID;
+                    }
+                if (sBrokerID == null)
+                    Send("9", "1=" + sAccount + SOH + "11=" + Get(oMsg, "11") + SOH + "41=" + sOrigID + SOH + "39=8" + SOH + "434=2" + SOH + "58=Unknown order." + SOH);
+                else
+                    Send("8", Report(oMsg, Get(oMsg, "11"), sBrokerID, "A", "5", int.Parse(Get(oMsg, "38"))) + "41=" + sOrigID + SOH);
             }
 
             /// <summary>An execution report's fields: the order's status (39, in the client's codes) and event (150), nothing filled.</summary>

@@ -53,6 +53,10 @@ Public Class DalveDexClientTests
             Assert.Equal(IOrder.enuOrderEvent.enuOrderAcknowleged, oOrder.OrderEvent)
             Assert.Equal("2", oServer.Orders(sToken).Key.Attribute("Typ").Value)
             Assert.Equal("101.5", oServer.Orders(sToken).Key.Attribute("Px").Value)
+            ' Replaced at the service, the order takes the new limit.
+            Assert.True(oClient.ReplaceOrder(sToken, StockOrder("IBM", ACCOUNT, IOrder.enuOrderType.enuLimit, 100.25), sError), sError)
+            Assert.True(PumpUntil(Function() oOrder.LimitPrice = 100.25))
+            Assert.Equal("100.25", oServer.Orders(sToken).Key.Attribute("Px").Value)
 
             Assert.True(oClient.CancelOrder(sToken, sError), sError)
             Assert.Contains("Removed " & sToken, colEvents)

@@ -113,6 +113,15 @@ Public Class GXTraderTests
             Assert.Equal(IOrder.enuOrderEvent.enuOrderAcknowleged, oOrder.OrderEvent)
             Assert.Equal(1, oServer.WorkingOrders(ACCOUNT).Count)
 
+            ' Replaced at the server: the order goes on under its new number, at the new limit.
+            oDetails.dLimitPrice = 99.25
+            Assert.True(oClient.ReplaceOrder(oOrder.OrderNumber, oDetails, sError), sError)
+            oOrder = oClient.OpenOrderCollection.Orders(0)
+            WaitFor(Function() oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderAcknowleged)
+            Assert.Equal(IOrder.enuOrderEvent.enuOrderAcknowleged, oOrder.OrderEvent)
+            Assert.Equal(99.25, oOrder.LimitPrice)
+            Assert.True(oServer.WorkingOrders(ACCOUNT).ContainsKey(oOrder.OrderNumber))
+
             Assert.True(oClient.CancelOrder(oOrder.OrderNumber, sError), sError)
             Assert.Equal(0, oClient.OpenOrderCollection.NumOrders)
             Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oClient.HistOrderCollection.Orders(0).OrderEvent)
