@@ -41,6 +41,9 @@ Public Class CDalveDexClient
     Private moNotifyManager As SyvaNo.CNotificationManager
     Private moThreadSynch As VelnoMex.frmThreadSynch
     Private moTimerPoll As Threading.Timer
+    ''' <summary>The brokerage window (View > Brokerage) over the accounts, orders and positions, made at the connect.</summary>
+    Private WithEvents moNSManager As VTBrokerageUI110.frmBrokerManager
+    Private msAccountHandle As String, msOrderHandle As String, msPositionHandle As String
 
     Private mbConnected As Boolean
     Private mbDisconnecting As Boolean
@@ -145,6 +148,18 @@ Public Class CDalveDexClient
         Next
 
         moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
+        Dim oWinInfo As ZenveLor.IWindowInfo = Nothing
+        moOTUtility.MainWindowDetails(oWinInfo)
+        moNSManager = New VTBrokerageUI110.frmBrokerManager
+        moNSManager.Initialize(True, False, False, True, Me, moTradePlanManager, moOTUtility, oWinInfo.Handle)
+        moNSManager.AccountsAdded(mcolAccounts)
+        moNSManager.OpenOrdersAdded(mcolOpenOrders)
+        moNSManager.HistOrdersAdded(mcolHistOrders)
+        moNSManager.OpenPositionsAdded(mcolOpenPositions)
+        moNSManager.HistPositionsAdded(mcolHistPositions)
+        moNotifyManager.AdviseAccountEvents(Broker, moNSManager, msAccountHandle)
+        moNotifyManager.AdviseOrderEvents(Broker, moNSManager, msOrderHandle)
+        moNotifyManager.AdvisePositionEvents(Broker, moNSManager, msPositionHandle)
         mbConnected = True
         moOTUtility.RelayBrokerConnection(True)
         moNotifyManager.NotifyBrokerEvent(Broker, Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, True, False)
@@ -163,6 +178,13 @@ Public Class CDalveDexClient
             End If
             If moTradePlanManager IsNot Nothing Then moTradePlanManager.Dispose()
             If moOTUtility IsNot Nothing Then moOTUtility.RelayBrokerConnection(False)
+            If moNSManager IsNot Nothing Then
+                moNotifyManager.UnadviseAccountEvents(Broker, msAccountHandle)
+                moNotifyManager.UnadviseOrderEvents(Broker, msOrderHandle)
+                moNotifyManager.UnadvisePositionEvents(Broker, msPositionHandle)
+                moNSManager.Shutdown()
+                moNSManager = Nothing
+            End If
             moTradePlanManager = Nothing
             mcolAccounts = Nothing
             mcolOpenOrders = Nothing
@@ -181,12 +203,43 @@ Public Class CDalveDexClient
     End Sub
 
     Private Sub ShowAccountInfo() Implements ZenveLor.IBrokerClient.ShowAccountInfo
+        ShowWindow(Sub() moNSManager.ShowAccountInfo())
     End Sub
 
     Private Sub ShowPositionInfo() Implements ZenveLor.IBrokerClient.ShowPositionInfo
+        ShowWindow(Sub() moNSManager.ShowPositionInfo())
     End Sub
 
     Private Sub ShowOrderInfo() Implements ZenveLor.IBrokerClient.ShowOrderInfo
+        ShowWindow(Sub() moNSManager.ShowOrderInfo())
+    End Sub
+
+    ''' <summary>The brokerage window brought up on one of its pages (while connected).</summary>
+    Private Sub ShowWindow(ByVal oShowPage As Action)
+        If moNSManager Is Nothing Then Exit Sub
+        moNSManager.WindowState = Windows.Forms.FormWindowState.Normal
+        oShowPage()
+        moNSManager.BringToFront()
+    End Sub
+
+    ''' <summary>Place Order in the window: the order dialog for the account, the order sent to the service.</summary>
+    Private Sub moNSManager_OnPlaceOrder(ByVal sAccountName As String) Handles moNSManager.OnPlaceOrder
+        Dim oOrder As ZenveLor.IOrder = New SyvaNo.COrder With {.AccountName = sAccountName}
+        Dim oSetup As New VTBrokerageUI110.frmOrderSetup
+        oSetup.Initialize(oOrder, OrderSupport(), False, False, True)
+        If oSetup.ShowDialog(moNSManager) <> Windows.Forms.DialogResult.OK Then Exit Sub
+        oSetup.GetValues(oOrder)
+        Dim oDetails As New ZenveLor.CTypePlaceOrderDetails With {.sAccountName = oOrder.AccountName, .sSymbol = oOrder.Symbol, .nSymbolType = ZenveLor.enuSymbolType.enuSymbolTypeInvalid,
+            .nPeriodicity = oOrder.Periodicity, .nCompression = oOrder.Compression, .nOrderAction = oOrder.OrderAction, .nOrderType = oOrder.OrderType,
+            .nOrderTIF = oOrder.TimeInForce, .sOrderRoute = oOrder.Route, .dStopPrice = oOrder.StopPrice, .dLimitPrice = oOrder.LimitPrice, .fQuantity = oOrder.Quantity}
+        Dim sToken As String = String.Empty
+        If Not PlaceOrder(oDetails, sToken, Nothing) Then moNSManager.ShowError(TL("Order could not be place for the following reason: '%1'", sToken))
+    End Sub
+
+    ''' <summary>Cancel Order in the window: the order cancelled at the service.</summary>
+    Private Sub moNSManager_OnCancelOrder(ByVal sOrderNumber As String) Handles moNSManager.OnCancelOrder
+        Dim sError As String = String.Empty
+        If Not CancelOrder(sOrderNumber, sError) Then moNSManager.ShowError(sError)
     End Sub
 
     Private Sub ShowNotifications() Implements ZenveLor.IBrokerClient.ShowNotifications

@@ -53,10 +53,14 @@ Friend Module BrokerFolder
         Return oSynch
     End Function
 
-    ''' <summary>The program's utility as far as a broker client asks it: the stocks named, on NYSE.</summary>
+    ''' <summary>The program's utility as far as a broker client asks it: the stocks named, on NYSE, and the main window.</summary>
     Friend Function Utility(ByVal ParamArray asStocks() As String) As IOTUtility
         Return MadeObject(Of IOTUtility).Make(
             "Mode", enuMode.REAL_MODE,
+            "MainWindowDetails", New Func(Of Object(), Object)(Function(a)
+                                                                   a(0) = MadeObject(Of IWindowInfo).Make("Handle", 0)
+                                                                   Return Nothing
+                                                               End Function),
             "GetSymbolInfo", New Func(Of Object(), Object)(Function(a)
                                                                If Not asStocks.Contains(CStr(a(0))) Then Return False
                                                                a(2) = MadeObject(Of INSSymbol).Make("Symbol", CStr(a(0)), "Country", "US", "Exchange", "NYSE",

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports Xunit
 Imports ZenveLor
 Imports VelnoMex
@@ -45,7 +46,25 @@ Public Class DalveDexClientTests
             Assert.False(oClient.PlaceOrder(StockOrder("IBM", ACCOUNT, IOrder.enuOrderType.enuLimit, 0), sToken, Nothing))
             Assert.Empty(oServer.Orders)
 
-            Assert.True(oClient.PlaceOrder(StockOrder("IBM", ACCOUNT, IOrder.enuOrderType.enuLimit, 101.5), sToken, Nothing), sToken)
+            ' View > Brokerage: the account's window; Place Order there, a limit buy of 100 IBM at 101.5.
+            oClient.ShowOrderInfo()
+            Dim oWindow As Form = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Visible AndAlso f.GetType().Name = "frmBrokerManager")
+            Assert.Contains(ACCOUNT, oWindow.Controls.Find("cmbAccount", True).Single().Text)
+            Dim oTimer As New Timer With {.Interval = 50}
+            AddHandler oTimer.Tick, Sub()
+                                        Dim oSetup As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmOrderSetup")
+                                        If oSetup Is Nothing Then Exit Sub
+                                        oTimer.Dispose()
+                                        Dim fnCtl = Function(sName As String) oSetup.Controls.Find(sName, True).Single()
+                                        fnCtl("txtSymbol").Text = "IBM"
+                                        CType(fnCtl("cmbType"), ComboBox).SelectedIndex = CType(fnCtl("cmbType"), ComboBox).FindStringExact("Limit")
+                                        fnCtl("txtLimitPrice").Text = "101.5"
+                                        fnCtl("txtQuantity").Text = "100"
+                                        CType(fnCtl("cmdOk"), Button).PerformClick()
+                                    End Sub
+            oTimer.Start()
+            CType(oWindow.Controls.Find("cmdPlaceOrder", True).Single(), Button).PerformClick()
+            sToken = oClient.OpenOrderCollection.Orders(0).OrderNumber
             Assert.Contains("Submitted " & sToken, colEvents)
             ' The service accepts it; the client reads that back.
             Assert.True(PumpUntil(Function() colEvents.Contains("Acknowledged " & sToken)), String.Join(", ", colEvents))

@@ -35,7 +35,7 @@ Public Class PaperCancelTests
         PaperTradingTests.OpenAccount(oClient, "Practice")
 
         oClient.ShowOrderInfo()
-        Dim oWindow As frmBrokerManager = Application.OpenForms.OfType(Of frmBrokerManager)().Single()
+        Dim oWindow As frmBrokerManager = Application.OpenForms.OfType(Of frmBrokerManager)().Single(Function(f) f.Visible)
         WhenShown("frmOrderSetup", Sub(f)
                                        Ctl(f, "txtSymbol").Text = "ACME"
                                        Choose(Ctl(f, "cmbType"), "Limit")
@@ -60,6 +60,7 @@ Public Class PaperCancelTests
 
         Assert.Equal(0, oClient.OpenOrderCollection.NumOrders)
         Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oClient.HistOrderCollection.Order(sNumber).OrderEvent)
+        oWindow.Shutdown()
         Assert.Equal("", ErrorLog())
     End Sub
 

@@ -96,7 +96,7 @@ Public Class FocusListPopupTests
         Item("mnuPopupAlertsDeleteAll").PerformClick()
         Dim oAlerts As INSCollection = CType(CObj(goAlertManager).Alerts, INSCollection)
         ' Without an alert the row's popup is the focus list's.
-        RightClick("ACME", "Name")
+        RightClick("ACME", "Symbol")
         Assert.False(Program.Main().mnuPopupAlerts.Visible)
         Program.Main().mnuPopupFL.Close()
 
@@ -106,7 +106,7 @@ Public Class FocusListPopupTests
         Dim oAlert As IAlert = CType(oAlerts(0), IAlert)
         Assert.False(oAlert.GTC)
 
-        RightClick("ACME", "Name")
+        RightClick("ACME", "Symbol")
         Assert.True(Program.Main().mnuPopupAlerts.Visible)
         Program.Main().mnuPopupAlerts.Close()
         ' Edit...: made good till cancelled.
