@@ -181,14 +181,14 @@ Partial Public Class CVTMain
         goBrokerManager.GameControl.StartGameSession(If(goGlobals.LabModeStartDate = Date.MinValue, Today, goGlobals.LabModeStartDate), 100000, 100, True)
     End Sub
 
-    ''' <summary>The chart book's page in use (the profile's, else the first page).</summary>
+    ''' <summary>The chart book's page in use (the profile's, else the first page), its folder made when it has none yet.</summary>
     Private Function CurrentPage() As String
         Dim sPage As String = goProfile.ChartBookPage
         If Len(sPage) = 0 Then
             sPage = TL("Page 1")
-            CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
             goProfile.ChartBookPage = sPage
         End If
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
         Return sPage
     End Function
 
@@ -595,8 +595,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuViewPrivoTraMethodClick() Implements IVTMDIMain.mnuViewPrivoTraMethodClick
-        ' The PrivoTra method chosen on the toolbar (the profile's settings) is run again.
-        goBrokerManager.GlobalTradePlanManager.RefreshTradeThrottle(True)
+        ' The PrivoTra method chosen on the toolbar (the profile's settings) is shown.
+        goBrokerManager.GlobalTradePlanManager.ShowTradeThrottle(Today, False, False)
     End Sub
 
     Public Sub mnuViewPrivoTraClick() Implements IVTMDIMain.mnuViewPrivoTraClick
@@ -612,6 +612,7 @@ Partial Public Class CVTMain
         If MsgBox(TL("Delete the profile %1?", IO.Path.GetFileNameWithoutExtension(sPath)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
         IO.File.Delete(sPath)
         moUI.InitializeProfileList()
+        moUI.UpdateRecentFileList(goProfile.ProfileDatabase)
     End Sub
 
     Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
@@ -1240,6 +1241,15 @@ Partial Public Class CVTMain
         End If
     End Sub
 
+    Private Sub PopupChartBook()
+        Dim oPopup As IVTMDIMainUIPopup = CType(moUI, IVTMDIMainUIPopup)
+        Dim bPage As Boolean = Directory.Exists(CSignalWatch.PageFolder(goProfile.ChartBookPage))
+        oPopup.mnuPopupChartBookRenameEnabled = bPage
+        oPopup.mnuPopupChartBookDeleteEnabled = bPage
+        oPopup.mnuPopupChartBookCopyLayoutEnabled = bPage
+        oPopup.PopupChartBookMenu()
+    End Sub
+
     Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
         If moActive Is Nothing Then Exit Sub
         Dim sPage As String = CurrentPage()
@@ -1247,8 +1257,11 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        ' The page goes; the book's first page left (none: a new one when next needed) is current.
         Dim sPage As String = CurrentPage()
-        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        goProfile.ChartBookPage = If(Directory.GetDirectories(CSignalWatch.PageFolder("")).Select(Function(s) IO.Path.GetFileName(s)).OrderBy(Function(s) s).FirstOrDefault(), "")
     End Sub
 
     Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
@@ -1258,19 +1271,21 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
-        ' The page's charts get the active chart's template.
-        If moActive Is Nothing Then Exit Sub
-        For Each oWindow As CChartWindow In mcolWindows.Values
-            oWindow.Chart.Template = moActive.Chart.Template
-            oWindow.Chart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+        ' A new page (layout) named by the user, with the current page's charts, becomes current.
+        Dim sPage As String = CurrentPage()
+        Dim sNew As String = InputBox(TL("Name of the new layout:"), TL("Copy to New Layout"), TL("%1 Copy", sPage))
+        If Len(Trim(sNew)) = 0 OrElse Not CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sNew) Then Exit Sub
+        For Each sFile As String In Directory.GetFiles(CSignalWatch.PageFolder(sPage))
+            File.Copy(sFile, IO.Path.Combine(CSignalWatch.PageFolder(sNew), IO.Path.GetFileName(sFile)))
         Next
+        goProfile.ChartBookPage = sNew
     End Sub
 
     Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
         Dim sPage As String = CurrentPage()
         Dim sNew As String = InputBox(TL("New name of the page %1:", sPage), TL("Rename Page"), sPage)
         If Len(Trim(sNew)) = 0 OrElse sNew = sPage Then Exit Sub
-        IO.Directory.Move(IO.Path.Combine(AppPath, "ChartBooks", sPage), IO.Path.Combine(AppPath, "ChartBooks", sNew))
+        IO.Directory.Move(CSignalWatch.PageFolder(sPage), CSignalWatch.PageFolder(sNew))
         goProfile.ChartBookPage = sNew
     End Sub
 
@@ -1313,19 +1328,51 @@ Partial Public Class CVTMain
         If ShowDialogForm(oForm) = DialogResult.OK Then VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
     End Sub
 
+    ''' <summary>
+    ''' The groups' location is how the world lays the groups out (placed by itself or in so many
+    ''' rows or columns, their spacing and radius), as Map Options sets it. Backup keeps it in the
+    ''' profile; Restore brings the backup back and Reset the layout of a new installation, and the
+    ''' world is laid out again.
+    ''' </summary>
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        ' The groups' places (the focus list's order) are saved under another name.
-        goProfileIni.SaveData("GroupsLocation", "Backup", goProfileIni.LoadData("GroupsLocation", "Current", ""))
+        With modMain.goUserInterface
+            goProfileIni.SaveData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement))
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            goProfileIni.SaveData("GroupsLocation", "MaxRadius", .MaxRadius)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
     End Sub
 
     Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", goProfileIni.LoadData("GroupsLocation", "Backup", ""))
-        RefreshFocusList()
+        With modMain.goUserInterface
+            .SectorPlacement = CType(goProfileIni.LoadData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement)), enuSectorPlacement)
+            .SectorMaxRows = goProfileIni.LoadData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            .SectorMaxCols = goProfileIni.LoadData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            .MaxRadius = goProfileIni.LoadData("GroupsLocation", "MaxRadius", .MaxRadius)
+            .GroupSpacingX = goProfileIni.LoadData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            .GroupSpacingY = goProfileIni.LoadData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
+        LayOutGroups()
     End Sub
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", "")
-        RefreshFocusList()
+        Dim oNew As IVTUserInterface = New CWorld(Nothing, Nothing)
+        With modMain.goUserInterface
+            .SectorPlacement = oNew.SectorPlacement
+            .SectorMaxRows = oNew.SectorMaxRows
+            .SectorMaxCols = oNew.SectorMaxCols
+            .MaxRadius = oNew.MaxRadius
+            .GroupSpacingX = oNew.GroupSpacingX
+            .GroupSpacingY = oNew.GroupSpacingY
+        End With
+        LayOutGroups()
+    End Sub
+
+    Private Sub LayOutGroups()
+        modMain.goUserInterface.SaveUserPreferences()
+        goWorld.UpdateWorld(True)
     End Sub
 
     Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
