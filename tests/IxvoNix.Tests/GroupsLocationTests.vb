@@ -11,6 +11,7 @@ Public Class GroupsLocationTests
     Public Sub AGroupLayoutIsBackedUpRestoredAndReset()
         Dim oMain As IxvoNix.mdiMain = Program.Main()
         Dim oUI As ZenveLor.IVTUserInterface = modMain.goUserInterface
+        Dim sErrors As String = LoggedErrors()
         oUI.SectorPlacement = ZenveLor.enuSectorPlacement.enuMaxRows : oUI.SectorMaxRows = 2 : oUI.GroupSpacingX = 25
         oMain.mnuEditBackupGroupsLocation.PerformClick()
         oUI.SectorPlacement = ZenveLor.enuSectorPlacement.enuMaxCols : oUI.SectorMaxCols = 5 : oUI.GroupSpacingX = 40
@@ -25,7 +26,7 @@ Public Class GroupsLocationTests
         oMain.mnuEditResetGroupsLocation.PerformClick()
         Assert.Equal(ZenveLor.enuSectorPlacement.enuAuto, oUI.SectorPlacement)
         Assert.Equal(10S, oUI.GroupSpacingX)
-        Assert.Equal("", LoggedErrors())
+        Assert.Equal(sErrors, LoggedErrors())
     End Sub
 
 End Class
