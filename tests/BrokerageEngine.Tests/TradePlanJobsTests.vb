@@ -87,7 +87,7 @@ Public Class TradePlanJobsTests
         Dim sError As String = ""
         Assert.True(oPlans.ManageTemplates(True, sError), sError)
         Assert.Equal({"Step 1: Orders", "Step 2: Orders, Orders"}, asSteps)
-        Assert.Equal({"Swing|Stocks/Futures|2|Yes"}, asListed)
+        Assert.Equal({"Default|Stocks/Futures|1|Yes", "Swing|Stocks/Futures|2|"}, asListed)
 
         ' Reopened from its file: the entry goes on to step 2, whose conditions end the plan.
         oPlans.CacheTemplates()
@@ -102,7 +102,7 @@ Public Class TradePlanJobsTests
         ' View > Quick Trade with the template chosen buys 100: the plan's entry.
         oPlans.ShowQuickTrade(oChart)
         Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmQuickTrade")
-        Assert.Equal({"(none)", "Swing"}, CType(Ctl(oWindow, "cboTemplate"), ComboBox).Items.Cast(Of String).ToArray)
+        Assert.Equal({"(none)", "Default", "Swing"}, CType(Ctl(oWindow, "cboTemplate"), ComboBox).Items.Cast(Of String).ToArray)
         CType(Ctl(oWindow, "cboTemplate"), ComboBox).SelectedItem = "Swing"
         Ctl(oWindow, "txtQuantity").Text = "100"
         Click(oWindow, "cmdBuy")

@@ -39,7 +39,8 @@ Friend Module Program
     Private Sub LayOut()
         For Each sFile As String In Directory.GetFiles(Path.Combine(msOut, "Dlls"))
             Dim sTo As String = Path.Combine(msDir, Path.GetFileName(sFile))
-            If Not File.Exists(sTo) Then File.Copy(sFile, sTo)
+            ' A data file the build made anew replaces the copy of an earlier run (an assembly in use is kept).
+            If Not File.Exists(sTo) OrElse (Path.GetExtension(sFile) <> ".dll" AndAlso File.GetLastWriteTimeUtc(sFile) > File.GetLastWriteTimeUtc(sTo)) Then File.Copy(sFile, sTo, True)
         Next
         Link(msDir, Path.Combine(msDir, "Dlls"))
         For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists", "ChartTemplates"}
@@ -117,18 +118,17 @@ Friend Module Program
 
     ''' <summary>
     ''' A menu command chosen while the window it opens is modal: the window found once shown (not
-    ''' the main or a chart window, nor one that was open before) is handed to oSeen and closed.
-    ''' Returns the window seen (Nothing when none showed).
+    ''' the main or a chart window) is handed to oSeen and closed. Returns the window seen (Nothing
+    ''' when none showed).
     ''' </summary>
     Friend Function ChooseWithDialog(Of T As Form)(ByVal oItem As ToolStripItem, Optional ByVal oSeen As Action(Of T) = Nothing) As T
         Dim oFound As T = Nothing
-        Dim colBefore As List(Of T) = OpenForms(Of T)()
         Dim oTimer As New Timer With {.Interval = 100}
         Dim nTicks As Integer
         AddHandler oTimer.Tick, Sub()
                                     nTicks += 1
                                     For Each oForm As T In OpenForms(Of T)()
-                                        If oForm.Visible AndAlso Not TypeOf oForm Is IxvoNix.frmDirectX AndAlso Not colBefore.Contains(oForm) Then
+                                        If oForm.Visible AndAlso Not TypeOf oForm Is IxvoNix.frmDirectX Then
                                             oTimer.Stop()
                                             oFound = oForm
                                             If Not oSeen Is Nothing Then oSeen(oForm)
