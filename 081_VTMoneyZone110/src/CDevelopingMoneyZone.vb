@@ -5,6 +5,6 @@ Option Explicit On
 ''' Money Zone 1's name for Money Zone 2's indicator, which computes the same without a boundary
 ''' setting.
 ''' </summary>
-Public Class CDevelopingMoneyZone
+Friend Class CDevelopingMoneyZone
     Inherits VTMoneyZoneTwo110.CDevelopingMoneyZone
 End Class

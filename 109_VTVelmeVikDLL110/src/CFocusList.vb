@@ -12,7 +12,7 @@ Imports VTProcess110
 Friend Class CFocusList
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
-    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice"}
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "OVSignal", "OVShares", "OVStrategy"}
     Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
 
     Private ReadOnly moMain As CVTMain
@@ -69,11 +69,12 @@ Friend Class CFocusList
         Next
     End Sub
 
-    ''' <summary>A column's value for the symbol: its own fields, or its last daily bar's.</summary>
-    Private Shared Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object
+    ''' <summary>A column's value for the symbol: its own fields, its OmniVest account's, or its last daily bar's.</summary>
+    Private Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object
         Select Case sColumn
             Case "Name" : Return tSymbol.sName
             Case "Exchange" : Return tSymbol.sExchange
+            Case "OVSignal", "OVShares", "OVStrategy" : Return moMain.OmniVestValue(sColumn, tSymbol.sSymbol)
         End Select
         If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return String.Empty
         Dim nLast As Integer = oDP.NumRec - 1

@@ -75,8 +75,24 @@ Partial Public Class CVTLaunch
             goGlobals.AutoTesting = (InStr(msCommandArgs, "/AutoBuild", CompareMethod.Text) > 0)
             goGlobals.Mode = enuMode.STARTUP_MODE
             Log("Starting: {0} {1}", sAppPath, msCommandArgs)
+            RegisterAppPath()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The program's folder under its App Paths key (as its installation sets it), where the version
+    ''' checker finds the program's files.
+    ''' </summary>
+    Private Sub RegisterAppPath()
+        Try
+            Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & Path.GetFileName(Application.ExecutablePath))
+                oKey.SetValue("", Application.ExecutablePath)
+                oKey.SetValue("Path", AppPath.TrimEnd("\"c))
+            End Using
+        Catch ex As Exception
+            Log("App Paths not registered: {0}", ex.Message)
         End Try
     End Sub
 
@@ -191,10 +207,18 @@ Partial Public Class CVTLaunch
         ' The brokerage engine: the paper accounts and the trade plans.
         StartBrokerage()
         goStrategyRunnerManager = New CStrategyRunnerManager
+        InitializeStrategyRunner()
 
         goProcess.ProcessMajor = String.Empty
         Return True
     End Function
+
+    ''' <summary>Strategy uploads and the server's signals sign in with the user of the data settings.</summary>
+    Friend Sub InitializeStrategyRunner()
+        Dim sUser As String = String.Empty, sPassword As String = String.Empty
+        CDBUtils.GetNSLogin(sUser, sPassword)
+        goStrategyRunnerManager.Initialize(sUser, sPassword)
+    End Sub
 
     ''' <summary>The profile used last (the first of the recent profiles), else the default one.</summary>
     Friend Function LastProfilePath() As String

@@ -80,31 +80,6 @@ Partial Public Class CVTMain
         modMain.goDataServer.FreeReference(oData, Nothing)
     End Function
 
-    ''' <summary>The correlation of two symbols' daily closes over the bars both have.</summary>
-    Private Function Correlation(ByVal tOne As tSymbol, ByVal tOther As tSymbol) As Double
-        Dim oData1 As CRTData = modMain.goDataServer.GetReference(tOne.sSymbol, tOne.sCountry, tOne.sExchange, tOne.nSymbolType, Nothing)
-        Dim oData2 As CRTData = modMain.goDataServer.GetReference(tOther.sSymbol, tOther.sCountry, tOther.sExchange, tOther.nSymbolType, Nothing)
-        Try
-            Dim oDP1 As IOTDP = oData1.DPObject(enuPeriodicity.enuPeriodDaily, 1), oDP2 As IOTDP = oData2.DPObject(enuPeriodicity.enuPeriodDaily, 1)
-            If oDP1 Is Nothing OrElse oDP2 Is Nothing Then Return 0
-            Dim nNum As Integer = Math.Min(oDP1.NumRec, oDP2.NumRec)
-            If nNum < 3 Then Return 0
-            Dim af1(nNum - 1), af2(nNum - 1) As Double
-            For n As Integer = 0 To nNum - 1
-                af1(n) = oDP1.Close(oDP1.NumRec - nNum + n) : af2(n) = oDP2.Close(oDP2.NumRec - nNum + n)
-            Next
-            Dim f1 As Double = af1.Average(), f2 As Double = af2.Average(), fCov, fVar1, fVar2 As Double
-            For n As Integer = 0 To nNum - 1
-                fCov += (af1(n) - f1) * (af2(n) - f2) : fVar1 += (af1(n) - f1) ^ 2 : fVar2 += (af2(n) - f2) ^ 2
-            Next
-            If fVar1 = 0 OrElse fVar2 = 0 Then Return 0
-            Return fCov / Math.Sqrt(fVar1 * fVar2)
-        Finally
-            modMain.goDataServer.FreeReference(oData1, Nothing)
-            modMain.goDataServer.FreeReference(oData2, Nothing)
-        End Try
-    End Function
-
     ''' <summary>A chart in a window of its own (089's floating chart window).</summary>
     Private Sub PlotFloating(ByVal sSymbol As String)
         Dim tSymbol As tSymbol
@@ -161,12 +136,6 @@ Partial Public Class CVTMain
         Return CType(goAlertManager, VTBrokerageEngine110.CVTAlertManager)
     End Function
 
-    ''' <summary>A game on the made market: the paper account's session from the playback's date.</summary>
-    Private Sub StartGame()
-        If goBrokerManager.GameControl Is Nothing Then Exit Sub
-        goBrokerManager.GameControl.StartGameSession(If(goGlobals.LabModeStartDate = Date.MinValue, Today, goGlobals.LabModeStartDate), 100000, 100, True)
-    End Sub
-
     ''' <summary>The chart book's page in use (the profile's, else the first page).</summary>
     Private Function CurrentPage() As String
         Dim sPage As String = goProfile.ChartBookPage
@@ -181,6 +150,8 @@ Partial Public Class CVTMain
     ''' <summary>A column of the focus list is shown, or hidden (the profile's Columns settings).</summary>
     Private Sub ToggleColumn(ByVal sColumn As String)
         If Len(sColumn) = 0 Then Exit Sub
+        ' Choosing an OmniVest column signs in to OmniVest again (when not signed in).
+        If sColumn.StartsWith("OV") Then mbOmniVestTried = False
         goProfileIni.SaveData("Columns", sColumn, Not goProfileIni.LoadData("Columns", sColumn, CFocusList.IsDefaultColumn(sColumn)))
         RefreshFocusList()
     End Sub
@@ -742,10 +713,22 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        ' The CD keys are checked by the vendor's licence server, which refuses here: the licence stays as it is.
-        Dim bEnterCDKeys, bDoNotAskAgain As Boolean
-        moLaunch.moCoreLib.InitializefrmCDKey(goGlobals.goIni.LoadData("Registration", "Name", ""), bEnterCDKeys, bDoNotAskAgain)
-        If bEnterCDKeys Then moLaunch.moSecurity.Initialize()
+        ' The user's ID and password go to the vendor's licence server (the web service's customer
+        ' lookup), which gives the customer's name and CD keys; it refuses here: the licence stays as it is.
+        Dim sDalrizaID As String = goGlobals.goIni.LoadData("Registration", "DalrizaID", ""), sPassword As String = String.Empty
+        Dim oForm As New CyraLia.frmGetMyCDKeys
+        If Not oForm.ShowUI(sDalrizaID, sPassword) Then Exit Sub
+        Dim bAnyNewKey, bGXTrader As Boolean, sName As String = String.Empty, lCustNum As Integer, sDalrizaPW As String = String.Empty
+        Dim bFound As Boolean = CType(moLaunch.moSignalWatch, IOTSignalWatch).GetMyCDKeys(sDalrizaID, sPassword, bAnyNewKey, sName, lCustNum, bGXTrader, sDalrizaPW)
+        oForm.HideUI()
+        If Not bFound Then
+            MsgBox(TL("The registration of %1 was not accepted.", sDalrizaID), MsgBoxStyle.Exclamation, TL("Registration"))
+            Exit Sub
+        End If
+        goGlobals.goIni.SaveData("Registration", "DalrizaID", sDalrizaID)
+        goGlobals.goIni.SaveData("Registration", "DalrizaPW", sDalrizaPW)
+        goGlobals.goIni.SaveData("Registration", "Name", sName)
+        If bAnyNewKey Then moLaunch.moSecurity.Initialize()
     End Sub
 
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
@@ -1070,19 +1053,16 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeClick
-        ' A game against the market with the server: its profile opens in the game mode.
-        goGlobals.ServerGameMode = True
-        goGlobals.Mode = enuMode.GAME_MODE
-        StartGame()
+        ' A game session of the trading simulator's server, run by this instructor.
+        StartInstructorGame()
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeAsStudentClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeAsStudentClick
-        goGlobals.ServerGameMode = True
-        goGlobals.Mode = enuMode.GAME_MODE
-        StartGame()
+        StartStudentGame()
     End Sub
 
     Public Sub mnuPopupTransformMultiplierEndSimulationClick() Implements IVTMDIMain.mnuPopupTransformMultiplierEndSimulationClick
+        If Not moSimulator Is Nothing AndAlso moSimulator.InSimulationSession AndAlso moSimulator.IsInstructor Then moSimulator.StopTradingSession()
         If Not goBrokerManager.GameControl Is Nothing Then goBrokerManager.GameControl.EndGameSession()
         goGlobals.ServerGameMode = False
         goGlobals.Mode = enuMode.REAL_MODE
@@ -1121,13 +1101,17 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupAddCorrelatedGroupClick() Implements IVTMDIMain.mnuPopupAddCorrelatedGroupClick
-        ' A group of the symbols moving with the selected one (their closes' correlation over the chart's bars).
-        Dim tSymbol As tSymbol = SelectedSymbol()
-        If Len(tSymbol.sSymbol) = 0 Then Exit Sub
-        Dim sGroup As String = tSymbol.sSymbol & " " & TL("Correlated")
-        For Each tOther As tSymbol In AllSymbols()
-            If String.Compare(tOther.sSymbol, tSymbol.sSymbol, True) <> 0 AndAlso Correlation(tSymbol, tOther) > 0.7 Then MoveToGroup(tOther, sGroup, True)
+        ' A group for the selected symbol: its peers as the analytics server ranks them (092's window,
+        ' signed in with the user of the data settings) join the focus list under the group's name.
+        Dim sUser As String = String.Empty, sPassword As String = String.Empty
+        CDBUtils.GetNSLogin(sUser, sPassword)
+        Dim sSymbol As String = SelectedSymbol().sSymbol, sGroup As String = String.Empty, atSymbols() As tSymbol = Nothing, nNumSymbols As Integer
+        If Not New QuariVex.frmAddGroupForSymbol().GetGroup(sUser, sPassword, False, sSymbol, sGroup, atSymbols, nNumSymbols) Then Exit Sub
+        Dim bGroupAdded, bExists As Boolean
+        For Each tMember As tSymbol In atSymbols.Take(nNumSymbols)
+            goWorld.AddSymbol(tMember.sSymbol, tMember.sCountry, tMember.sExchange, tMember.nSymbolType, tMember.sSymbol, tMember.sSymbol, sGroup, 0, CType(moLaunch, IOTProcessCallback).GetDefaultDataSource(), "", bGroupAdded, bExists, True)
         Next
+        CType(goWorld, CWorld).SelectedGroup = sGroup
         RefreshFocusList()
     End Sub
 
@@ -1363,7 +1347,9 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
+        ' While the feature is on, the playback's controls (the world's playback panel, its popup) show.
         moUI.mnuViewPlaybackFeatureChecked = Not moUI.mnuViewPlaybackFeatureChecked
+        If moUI.mnuViewPlaybackFeatureChecked Then CType(moUI, IVTMDIMainUIPopup).PopupPlaybackMenu()
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick

@@ -43,7 +43,7 @@ Public Class CWorld
             If String.Compare(oTable.Name, TABLE_FOCUSLIST, True) = 0 Then Exit Sub
         Next
         oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(50), [Country] TEXT(10), [Exchange] TEXT(50), [ExchangeName] TEXT(50), [Type] SHORT, [Name] TEXT(255), [BaseSymbol] TEXT(50), " &
-                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [WatchList] BIT, [DataSource] TEXT(50), [DataPath] TEXT(255), " & STATS_COLUMNS & ")")
+                    "[NVIndustry] TEXT(255), [TradeSession] SHORT, [WatchList] BIT, [DataSource] TEXT(50), [DataPath] TEXT(255), [DisplaySymbol] TEXT(50), [DisplayGroup] TEXT(255), " & STATS_COLUMNS & ")")
     End Sub
 
     ''' <summary>The focus list's rows as symbols (sGroup from NVIndustry).</summary>

@@ -2,7 +2,8 @@
 -- a Jet database, kept as the Jet stand-in's SQLite file. Ini holds the profile's settings (CIni's
 -- table), FocusList its symbols (a row a symbol: its group in NVIndustry, the data source its
 -- bars come from, its exchange as the symbol lists sort it (Exchange) and as the analysis finds it
--- (ExchangeName), and the signal statistics the analysis writes), PeriodSettings its timeframes (empty: the daily one is made when it opens).
+-- (ExchangeName), the symbol and group a game's students are shown (DisplaySymbol, DisplayGroup: the
+-- trading simulator's masks), and the signal statistics the analysis writes), PeriodSettings its timeframes (empty: the daily one is made when it opens).
 BEGIN;
 
 CREATE TABLE [Ini] ([Section] TEXT(255) NOT NULL COLLATE NOCASE, [Item] TEXT(255) NOT NULL COLLATE NOCASE, [Type] INT NOT NULL, [Description] TEXT(255) COLLATE NOCASE,
@@ -11,6 +12,7 @@ CREATE TABLE [Ini] ([Section] TEXT(255) NOT NULL COLLATE NOCASE, [Item] TEXT(255
 
 CREATE TABLE [FocusList] ([Symbol] TEXT(50) COLLATE NOCASE, [Country] TEXT(10) COLLATE NOCASE, [Exchange] TEXT(50) COLLATE NOCASE, [ExchangeName] TEXT(50) COLLATE NOCASE, [Type] SMALLINT, [Name] TEXT(255) COLLATE NOCASE,
     [BaseSymbol] TEXT(50) COLLATE NOCASE, [NVIndustry] TEXT(255) COLLATE NOCASE, [TradeSession] SMALLINT, [WatchList] BIT NOT NULL DEFAULT 0, [DataSource] TEXT(50) COLLATE NOCASE, [DataPath] TEXT(255) COLLATE NOCASE,
+    [DisplaySymbol] TEXT(50) COLLATE NOCASE, [DisplayGroup] TEXT(255) COLLATE NOCASE,
     [Sig] INT, [ADV] INT, [Bars] INT, [SigType] INT, [AdvisorCutoff] INT, [Strategy] TEXT(255), [SigRunDate] DATETIME,
     [BTHR] INT, [BTAPR] INT, [BTProfPct] INT, [BTNL] INT, [BTNS] INT, [BTNT] INT, [BTPL] INT, [BTPS] INT, [BTPT] INT, [BTZS] INT, [BTTDays] INT,
     [FTHR] INT, [FTAPR] INT, [FTProfPct] INT, [FTNL] INT, [FTNS] INT, [FTNT] INT, [FTPL] INT, [FTPS] INT, [FTPT] INT, [FTZS] INT, [FTTDays] INT,

@@ -6,7 +6,9 @@
 // search list (the whole table, or the symbol's sector, group or subgroup), ranked by the chosen
 // method and cut to the number asked for: correlation, beta or relative strength of the daily
 // closes against the symbol's, a data column in the order asked for, or an ETF's weights. A login
-// without a user name is refused. It never calls the client back.
+// without a user name is refused. A refusal comes back as a fault, not inside a result (Mono cannot
+// write a FaultException there), and with its text (which Mono sends only with
+// IncludeExceptionDetailInFaults). It never calls the client back.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -39,6 +41,7 @@ namespace AnalyticsServerStandIn
         public bool IsETF { get { return Weights.Count > 0; } }
     }
 
+    [ServiceBehavior(IncludeExceptionDetailInFaults = true)]
     public sealed class AnalyticsService : IAnalyticsService
     {
         const short DAILY = 2;
@@ -81,7 +84,7 @@ namespace AnalyticsServerStandIn
         public AnalyticsServerLoginResult Login(byte[] anDalrizaID, byte[] anPassword, string sUserName, string sProduct, string sProductVersion, string sAPIVersion, string sProtocolVersion, string sOSVersion, string sReserved)
         {
             if (VelnoMex.modCommGlobal.DecryptTripleDES(anDalrizaID).Length == 0)
-                return new AnalyticsServerLoginResult(false, new FaultException("Invalid user name or password."));
+                throw new FaultException("Invalid user name or password.");
             return new AnalyticsServerLoginResult(true, null)
             {
                 ServerVersion = sProtocolVersion,
@@ -104,7 +107,7 @@ namespace AnalyticsServerStandIn
         {
             TableSymbol oRow = Find(symbol);
             if (oRow == null)
-                return new SymbolInfoResult(false, new FaultException("Symbol " + symbol + " not found."));
+                throw new FaultException("Symbol " + symbol + " not found.");
             return new SymbolInfoResult(true, null)
             {
                 Symbol = oRow.Symbol, Name = oRow.Name, Country = "US", Exchange = oRow.Exchange, SymbolType = oRow.IsETF ? 'E' : 'S',
@@ -116,11 +119,11 @@ namespace AnalyticsServerStandIn
         {
             TableSymbol oBase = Find(symbol);
             if (oBase == null)
-                return new BuildGroupResult(false, new FaultException("Symbol " + symbol + " not found."));
+                throw new FaultException("Symbol " + symbol + " not found.");
             if ("cbr".IndexOf(method) >= 0 && (periodicity != DAILY || compression != 1))
-                return new BuildGroupResult(false, new FaultException("Only daily bars are available."));
+                throw new FaultException("Only daily bars are available.");
             if (method == 'f' && Array.FindIndex(Columns, o => o.Id == fieldId) < 0)
-                return new BuildGroupResult(false, new FaultException("Unknown data column " + fieldId + "."));
+                throw new FaultException("Unknown data column " + fieldId + ".");
 
             IEnumerable<TableSymbol> oCandidates = Table.Where(o => !o.IsETF && o != oBase);
             if (method == 'w')
@@ -140,7 +143,7 @@ namespace AnalyticsServerStandIn
                 case 'r': fnRank = o => (o.Closes.Last() / o.Closes.First()) / (oBase.Closes.Last() / oBase.Closes.First()); break;
                 case 'w': fnRank = o => oBase.Weights[o.Symbol]; break;
                 case 'f': fnRank = o => o.Fields[Array.FindIndex(Columns, c => c.Id == fieldId)]; break;
-                default: return new BuildGroupResult(false, new FaultException("Unknown method '" + method + "'."));
+                default: throw new FaultException("Unknown method '" + method + "'.");
             }
 
             var oRanked = oCandidates.Select(o => new { Row = o, Value = fnRank(o) });

@@ -4,14 +4,21 @@
 // both on 127.0.0.1, at the two addresses the clients build on the same host and port: Connect
 // answers the server's version and the lowest client version it takes (11.3.36.0, or the one given
 // at the start); a login without a user name is refused; a named user gets a customer number and
-// one empty trading account of its name. It holds no orders or positions and publishes nothing.
+// one trading account of its name, with the strategies it follows and the open positions and orders
+// OmniVestServer.xml lists for the user (beside the program; none when not listed). It publishes
+// nothing.
 // A refusal comes back as a fault, not inside a result (Mono cannot write a FaultException
 // there), and with its text (which Mono sends only with IncludeExceptionDetailInFaults).
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Linq;
 using System.ServiceModel;
 using System.Threading;
+using System.Xml.Linq;
 using OmniVest;
+using TELDAREL;
+using ZenveLor;
 
 namespace OmniVestServerStandIn
 {
@@ -23,6 +30,8 @@ namespace OmniVestServerStandIn
         [OperationContract] void ImAlive();
         [OperationContract] LoginResult Login(byte[] anSelvaTo, byte[] anPassword, string sUserName, string sProduct, string sProductVersion, string sProtocolVersion, string sOSVersion, string sReserved);
         [OperationContract] bool Disconnect();
+        [OperationContract] OpenOrdersResult GetOpenOrders();
+        [OperationContract] OpenPositionsResult GetOpenPositions();
     }
 
     /// <summary>The server's side of IOmniVestPublisherServer, the same operations.</summary>
@@ -41,11 +50,30 @@ namespace OmniVestServerStandIn
         const string SERVER_VERSION = "11.3.36.0";
 
         readonly string msRequiredVersion;
+        readonly XElement moData;
         readonly Dictionary<string, int> moCustomers = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase);
+        readonly Dictionary<string, string> moLogins = new Dictionary<string, string>();
 
-        public OmniVestService(string sRequiredVersion)
+        /// <summary>sDataFile: the accounts' data (OmniVestServer.xml); none when it is missing.</summary>
+        public OmniVestService(string sRequiredVersion, string sDataFile)
         {
             msRequiredVersion = sRequiredVersion;
+            moData = File.Exists(sDataFile) ? XElement.Load(sDataFile) : new XElement("OmniVestServer");
+        }
+
+        /// <summary>The data of the signed-in user's account.</summary>
+        IEnumerable<XElement> Account(string sElement)
+        {
+            string sUser;
+            lock (moLogins)
+                if (!moLogins.TryGetValue(OperationContext.Current.SessionId, out sUser))
+                    throw new FaultException("Not logged in.");
+            return moData.Elements("Account").Where(o => string.Equals((string)o.Attribute("User"), sUser, StringComparison.OrdinalIgnoreCase)).Elements(sElement);
+        }
+
+        static SymbolInfo Symbol(XElement oItem)
+        {
+            return new SymbolInfo((string)oItem.Attribute("Symbol"), "US", string.Empty, enuSymbolType.enuSymbolTypeStock);
         }
 
         public bool Connect(out string latestAPIVersion, out string requiredAPIVersion)
@@ -68,6 +96,10 @@ namespace OmniVestServerStandIn
             lock (moCustomers)
                 if (!moCustomers.TryGetValue(sUser, out nCustomer))
                     moCustomers.Add(sUser, nCustomer = 1000 + moCustomers.Count + 1);
+            lock (moLogins)
+                moLogins[OperationContext.Current.SessionId] = sUser;
+            var oAccount = new AccountInfo(nCustomer, sUser, 100);
+            oAccount.Strategies.AddRange(Account("Strategy").Select(o => new StrategyInfo((int)o.Attribute("Id"), (string)o.Attribute("Name"))));
             return new LoginResult
             {
                 Succeeded = true,
@@ -75,14 +107,38 @@ namespace OmniVestServerStandIn
                 CustNum = nCustomer,
                 Entitlements = string.Empty,
                 StrategiesOwned = new List<StrategyInfo>(),
-                StrategiesSubscribed = new List<StrategyInfo>(),
-                Accounts = new List<AccountInfo> { new AccountInfo(nCustomer, sUser, 100) },
+                StrategiesSubscribed = oAccount.Strategies.ToList(),
+                Accounts = new List<AccountInfo> { oAccount },
             };
         }
 
         public bool Disconnect()
         {
             return true;
+        }
+
+        public OpenOrdersResult GetOpenOrders()
+        {
+            var oResult = new OpenOrdersResult(0) { Succeeded = true };
+            foreach (XElement oOrder in Account("Order"))
+                oResult.AddOrder(new OrderInfo((int)oOrder.Attribute("Strategy"), Symbol(oOrder))
+                {
+                    Action = (IOrder.enuOrderAction)Enum.Parse(typeof(IOrder.enuOrderAction), "enu" + (string)oOrder.Attribute("Action")),
+                    Quantity = (int)oOrder.Attribute("Quantity"),
+                });
+            return oResult;
+        }
+
+        public OpenPositionsResult GetOpenPositions()
+        {
+            var oResult = new OpenPositionsResult(0) { Succeeded = true };
+            foreach (XElement oPosition in Account("Position"))
+                oResult.AddPosition(new PositionInfo((int)oPosition.Attribute("Strategy"), Symbol(oPosition))
+                {
+                    Quantity = (int)oPosition.Attribute("Quantity"),
+                    EntryPrice = (decimal)oPosition.Attribute("EntryPrice"),
+                });
+            return oResult;
         }
     }
 
@@ -96,7 +152,7 @@ namespace OmniVestServerStandIn
         /// </summary>
         public OmniVestServerHost(int nPort, string sRequiredVersion)
         {
-            moHost = new ServiceHost(new OmniVestService(sRequiredVersion));
+            moHost = new ServiceHost(new OmniVestService(sRequiredVersion, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "OmniVestServer.xml")));
             // One listener for both addresses (Mono opens one per listen address and binding).
             var oListenUri = new Uri("net.tcp://127.0.0.1:" + nPort + "/");
             var oBinding = new NetTcpBinding(SecurityMode.None);

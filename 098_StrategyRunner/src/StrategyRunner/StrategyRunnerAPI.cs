@@ -1881,8 +1881,9 @@ namespace StrategyRunner
                 try
                 {
                     // Close can throw on a faulted channel. In that case Abort tears it down
-                    // without the graceful handshake.
-                    moProxy.Close();
+                    // without the graceful handshake. Mono's duplex channel never ends a close and
+                    // waits out its timeout (one minute for Close() and Dispose()): a short one.
+                    moProxy.InnerChannel.Close(TimeSpan.FromSeconds(1));
                 }
                 catch
                 {
@@ -1890,7 +1891,6 @@ namespace StrategyRunner
                 }
                 finally
                 {
-                    moProxy.InnerChannel.Dispose();
                     moProxy = null;
                 }
             }

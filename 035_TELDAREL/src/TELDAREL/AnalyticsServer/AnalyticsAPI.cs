@@ -387,8 +387,9 @@ namespace TELDAREL.AnalyticsServer
                 try
                 {
                     // Close can throw on a faulted channel; Abort then releases it without a
-                    // handshake.
-                    moProxy.Close();
+                    // handshake. Mono's duplex channel never ends a close and waits out its
+                    // timeout (one minute for Close() and Dispose()): a short one is given.
+                    moProxy.InnerChannel.Close(TimeSpan.FromSeconds(1));
                 }
                 catch
                 {
@@ -396,7 +397,6 @@ namespace TELDAREL.AnalyticsServer
                 }
                 finally
                 {
-                    moProxy.InnerChannel.Dispose();
                     moProxy = null;
                 }
             }
