@@ -961,8 +961,9 @@ Public Class CGeometry
             End If
         Next i
 
-        ' The array grows one slot at a time so that index mnPCCount exists before it is filled.
-        If mnPCCount > UBound(matGeometryPC) Then
+        ' The array grows one slot at a time so that index mnPCCount exists before it is filled (the
+        ' first record makes it).
+        If matGeometryPC Is Nothing OrElse mnPCCount > UBound(matGeometryPC) Then
             ReDim Preserve matGeometryPC(mnPCCount)
         End If
         lRecord = mnPCCount

@@ -11,6 +11,8 @@ Imports ZenveLor
 <ComClass("9F386B2E-46BA-4D51-8C2F-5CF142FCAA3A", "DF4E9692-5EC2-4F22-B8B1-7043BC9078DE")> Public Class CGeometryServer
 
     Private moUI As IOTUIDataServer
+    ''' <summary>077's client of the geometry scan servers, whose events bring the symbols' geometry and clocks.</summary>
+    Private WithEvents moAPI As VTMWAPI110.CServerScanAPI
     Private mbEnabled As Boolean
     Private mbRequestsAllowed As Boolean
     Private mbInEvent As Boolean
@@ -39,6 +41,12 @@ Imports ZenveLor
     Private mlNumHistHandles As Integer
 
     Private Const DATE_INVALID As Date = #1/1/1970#
+
+    Public Sub New()
+        mcolGeometry = New SortedList(Of String, CGeometry)
+        mcolHandles = New SortedList(Of Integer, CGeometry)
+        mcolHistDates = New SortedList(Of String, Date)
+    End Sub
 
 #Region "Constructor / Initialize"
 
@@ -71,7 +79,8 @@ Imports ZenveLor
     End Sub
 
     ''' <summary>
-    ''' Nothing assigns the result, so this returns False.
+    ''' Logs in at the first of asServers' gateways for the geometry service: True once asked; the
+    ''' answer comes with OnLogon, and the symbols referenced are then registered.
     ''' </summary>
     Public Function Initialize(ByRef asServers() As String, ByVal nPort As Integer, _
     ByVal lTimeOut As Integer, ByVal sUserName As String, ByVal sPassword As String) As Boolean
@@ -88,6 +97,9 @@ Imports ZenveLor
         'Replace:   None known
         '**********************************************
         Try
+            moAPI = New VTMWAPI110.CServerScanAPI
+            moAPI.Initialize(asServers, nPort, lTimeOut, ObviRia.enuScanService.enuGeometry, sUserName, sPassword)
+            Initialize = True
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -130,6 +142,9 @@ Imports ZenveLor
         'Called when Framework is closed
         '**********************************************
         Try
+            StopProcessing()
+            If Not moAPI Is Nothing Then moAPI.Terminate()
+            moAPI = Nothing
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -162,12 +177,21 @@ Imports ZenveLor
         'Replace:   None known
         '**********************************************
         Try
+            ' The measures are the transform's measurements (their ProgIDs, CMeasure<Name>): the
+            ' servers measure <Name>.
+            If Not moAPI Is Nothing Then moAPI.SetTransform(Measure(sTransformHeight), Measure(sTransformRadius), Measure(sTransformBodyColor), _
+                Measure(sTransformRoofColor), Measure(sTransformClockLeading), Measure(sTransformClockTrend))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
     End Sub
+    Private Shared Function Measure(ByVal sProgID As String) As ObviRia.enuMeasure
+        Dim nMeasure As ObviRia.enuMeasure = ObviRia.enuMeasure.enuInvalid
+        [Enum].TryParse("enu" & Replace(Mid(sProgID, InStrRev(sProgID, ".") + 1), "CMeasure", ""), nMeasure)
+        Return nMeasure
+    End Function
 #End Region
 
 #Region " Geometry Handle Management "
@@ -256,12 +280,16 @@ Imports ZenveLor
 
     Private Sub OpenHandle(ByVal oGeometry As CGeometry)
         '*****************************************************
-        'Purpose:      Nothing for a Geometry Server to do when
-        '   Geometry opens
+        'Purpose:      The symbol is registered with the servers (once
+        '   logged in), under the handle they give it
         'Arguments:    The reference
         'Returns:      Nothing
         '*****************************************************
-
+        If Not mbRequestsAllowed OrElse mcolHandles.ContainsValue(oGeometry) Then Exit Sub
+        Dim alId() As Integer = Nothing
+        moAPI.RegisterSymbols(New String() {oGeometry.Symbol}, New String() {oGeometry.Country}, New String() {oGeometry.Exchange}, New enuSymbolType() {oGeometry.SymbolType}, 1, alId)
+        oGeometry.Handle = alId(0)
+        mcolHandles(alId(0)) = oGeometry
     End Sub
 
 #End Region
@@ -347,7 +375,44 @@ Imports ZenveLor
         '**********************************************
         'Returns:   Never
         '**********************************************
+        If Not mcolHandles.ContainsKey(oGeometry.Handle) Then Exit Sub
+        If mbRequestsAllowed Then moAPI.UnregisterSymbols(New Integer() {oGeometry.Handle}, 1)
+        mcolHandles.Remove(oGeometry.Handle)
+    End Sub
 
+    ''' <summary>Logged in: the symbols referenced are registered; refused, the UI logs why.</summary>
+    Private Sub moAPI_OnLogon(ByVal nStatus As ObviRia.enuNSError) Handles moAPI.OnLogon
+        mbRequestsAllowed = (nStatus = ObviRia.enuNSError.enuNoError)
+        If mbRequestsAllowed Then
+            StartProcessing()
+        ElseIf Not moUI Is Nothing Then
+            moUI.Log("Geometry server: logon refused (" & nStatus.ToString() & ")")
+        End If
+    End Sub
+
+    ''' <summary>Each symbol's geometry of the servers' timeframe, by its handle.</summary>
+    Private Sub moAPI_OnGeometryChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGeometryData As VTMWAPI110.CGeometryData) Handles moAPI.OnGeometryChange
+        mbInEvent = True
+        For nIndex As Integer = 0 To oGeometryData.Count - 1
+            Dim tGeometry As ObviRia.tGeometry = oGeometryData.GeometryData(nIndex)
+            If mcolHandles.ContainsKey(tGeometry.lSymbolId) Then mcolHandles(tGeometry.lSymbolId).SetGeometryDataPC(nPeriodicity, nCompression, _
+                tGeometry.nHeight, tGeometry.nTrailHeight, tGeometry.byRadius, tGeometry.byBodyColor, tGeometry.byRoofColor, True)
+        Next
+        mbInEvent = False
+    End Sub
+
+    ''' <summary>
+    ''' Each symbol's leading and trend clocks of the servers' timeframe; the servers measure that
+    ''' one timeframe, so its clock is also the symbol's composite.
+    ''' </summary>
+    Private Sub moAPI_OnSymbolClockChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oClockData As VTMWAPI110.CSymbolClockData) Handles moAPI.OnSymbolClockChange
+        For nIndex As Integer = 0 To oClockData.Count - 1
+            Dim tClock As ObviRia.tSymbolClock = oClockData.ClockData(nIndex)
+            If Not mcolHandles.ContainsKey(tClock.lSymbolId) Then Continue For
+            Dim nColor As Integer = If(goTransform Is Nothing, 0, goTransform.ClockColor(tClock.fClockLeading))
+            mcolHandles(tClock.lSymbolId).SetClockDataPC(nPeriodicity, nCompression, tClock.fClockLeading, tClock.fClockTrend, nColor)
+            mcolHandles(tClock.lSymbolId).SetCompClockData(tClock.fClockLeading, tClock.fClockTrend, nColor)
+        Next
     End Sub
 
     Private Function Initialize_Failure(ByRef nCount As Integer) As Boolean
@@ -375,7 +440,7 @@ Imports ZenveLor
 
         Dim oGeometry As CGeometry
 
-        ' Walks the objects in SortedList key order. OpenHandle has an empty body for this server.
+        ' Walks the objects in SortedList key order.
         For Each oGeometry In mcolGeometry.Values
             OpenHandle(oGeometry)
         Next oGeometry
@@ -604,8 +669,7 @@ Imports ZenveLor
             Dim sNativeStack As String = String.Empty
 
             Try
-                ' Always False in this class.
-                Initialized = False
+                Initialized = Not moAPI Is Nothing
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)

@@ -1480,7 +1480,10 @@ Partial Public Class CTransform
         End Try
     End Sub
 
+    ''' <summary>The geometry scan servers measure what the transform measures.</summary>
     Private Sub SetGeometryScansTransform()
+        If goServerScans Is Nothing Then Exit Sub
+        goServerScans.SetTransfrom(moTransformHeight.ProgID, moTransformRadius.ProgID, moTransformBodyColor.ProgID, moTransformRoofColor.ProgID, moTransformClockLeading.ProgID, moTransformClockTrend.ProgID)
     End Sub
 
     Public Function GetAllProgIDs() As String()

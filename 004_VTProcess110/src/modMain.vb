@@ -41,6 +41,8 @@ Public Module modMain
 	Public goGraphicalObjects As CGraphicalObjects
 	Public goDataServer As CDataServer
 	Public goTransform As CTransform
+	' The geometry scan servers' client (the leading indicator's clocks), while they are enabled.
+	Public goServerScans As CGeometryServer
 	Public goDataSymbolObject As CSymbol
 	Friend Const COTDATABASE As String = "\Database\cot32.otd"
 	Friend Const SEASONALITYDATABASE As String = "\Database\season32.otd"

@@ -12,7 +12,7 @@ Imports VTProcess110
 Friend Class CFocusList
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
-    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "OVSignal", "OVShares", "OVStrategy"}
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "OVSignal", "OVShares", "OVStrategy", "Comp"}
     Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
 
     Private ReadOnly moMain As CVTMain
@@ -75,6 +75,7 @@ Friend Class CFocusList
             Case "Name" : Return tSymbol.sName
             Case "Exchange" : Return tSymbol.sExchange
             Case "OVSignal", "OVShares", "OVStrategy" : Return moMain.OmniVestValue(sColumn, tSymbol.sSymbol)
+            Case "Comp" : Return moMain.LeadingIndicatorValue(tSymbol.sSymbol)
         End Select
         If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return String.Empty
         Dim nLast As Integer = oDP.NumRec - 1
@@ -94,6 +95,15 @@ Friend Class CFocusList
         End Select
         Return String.Empty
     End Function
+
+    ''' <summary>One column's values anew (the leading indicator's clocks as they arrive).</summary>
+    Friend Sub RefreshColumn(ByVal sColumn As String)
+        If moGrid Is Nothing OrElse Not moGrid.Columns.Contains(sColumn) Then Exit Sub
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            Dim tSymbol As tSymbol
+            If moMain.ResolveSymbol(CStr(oRow.Cells("Symbol").Value), tSymbol) Then oRow.Cells(sColumn).Value = Value(sColumn, tSymbol, Nothing)
+        Next
+    End Sub
 
     ''' <summary>The selected row's symbol (an empty one when none is selected).</summary>
     Friend ReadOnly Property SelectedSymbol() As tSymbol
@@ -133,7 +143,8 @@ Friend Class CFocusList
         Else
             moGrid.CurrentCell = moGrid.Rows(e.RowIndex).Cells(Math.Max(0, e.ColumnIndex))
             CType(goWorld, CWorld).SelectedGroup = If(e.ColumnIndex = 0, CStr(moGrid.Rows(e.RowIndex).Cells("Group").Value), String.Empty)
-            oPopup.PopupFLMenu()
+            ' The leading indicator's column has the leading indicator's popup.
+            If e.ColumnIndex >= 0 AndAlso moGrid.Columns(e.ColumnIndex).Name = "Comp" Then moMain.PopupLeadingIndicatorMenu() Else oPopup.PopupFLMenu()
         End If
     End Sub
 End Class

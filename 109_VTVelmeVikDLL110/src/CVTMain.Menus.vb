@@ -163,16 +163,11 @@ Partial Public Class CVTMain
         RefreshFocusList()
     End Sub
 
-    ''' <summary>The geometry server (the measures of the symbols' shapes): the stand-in of 077 on this machine.</summary>
+    ''' <summary>The geometry scan servers (the measures of the symbols' shapes and clocks) are enabled, or disabled.</summary>
     Private Sub SetGeometryServer(ByVal bEnable As Boolean)
-        goGlobals.GeometryServer = bEnable
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", bEnable)
-        CType(moUI, IVTMDIMainUIPopup).mnuPopupLeadingIndicatorEnableGeometryServerVisible = Not bEnable
-        CType(moUI, IVTMDIMainUIPopup).mnuPopupLeadingIndicatorDisableGeometryServerVisible = bEnable
-        Dim oSecurity As VTIndi110.CSecurity = moLaunch.moSecurity
-        moUI.UpdateMenuStatus(bEnable, oSecurity.AuthorizedFulcrum, False, oSecurity.AuthorizedMoneyZone, False,
-                              oSecurity.AuthorizedTradeScope, oSecurity.AuthorizedDalveDex, oSecurity.AuthorizedETFTrader, oSecurity.AuthorizedOptionsModule, oSecurity.AuthorizedDynamicTarget,
-                              oSecurity.AuthorizedPrivoTra, oSecurity.AuthorizedTradeEqualizer, False, goGlobals.DalrizaInternal)
+        If bEnable Then ConnectGeometryServer() Else DisconnectGeometryServer()
+        RefreshFocusList()
     End Sub
 
     Private Sub OpenDocument(ByVal sPath As String)

@@ -1,11 +1,14 @@
 Option Strict Off
 Option Explicit On
 
+Imports VTProcess110
+
 ''' <summary>
 ''' The vendor's services the menus reach, each through its own client library, signed in with the
 ''' user of the data settings (the OmniData user, whom the gateway signs in): the trading
 ''' simulator's server (101), where an instructor runs a game session and students join it; the
-''' OmniVest server (094), whose account the focus list's OmniVest columns show.
+''' OmniVest server (094), whose account the focus list's OmniVest columns show; the geometry scan
+''' servers (077), whose clocks its leading indicator column shows.
 ''' </summary>
 Partial Public Class CVTMain
 
@@ -81,8 +84,9 @@ Partial Public Class CVTMain
 
     ''' <summary>
     ''' A value of the focus list's OmniVest columns for the symbol, from the OmniVest account of the
-    ''' user of the data settings (signed in on first use): the shares of its open position
-    ''' (OVShares), the action of its open order (OVSignal), the strategy of either (OVStrategy).
+    ''' user of the data settings (signed in on first use): its open position's shares (OVShares)
+    ''' and side, else its open order's action (OVSignal, the menu's OVPos), the strategy of either
+    ''' (OVStrategy).
     ''' </summary>
     Friend Function OmniVestValue(ByVal sColumn As String, ByVal sSymbol As String) As Object
         If moOmniVest Is Nothing AndAlso Not mbOmniVestTried Then ConnectOmniVest()
@@ -91,7 +95,7 @@ Partial Public Class CVTMain
         Dim oOrder As OmniVest.OrderInfo = moOmniVestOrders.FirstOrDefault(Function(o) String.Compare(o.Symbol.Symbol, sSymbol, True) = 0)
         Select Case sColumn
             Case "OVShares" : Return If(oPosition Is Nothing, String.Empty, CObj(oPosition.Quantity))
-            Case "OVSignal" : Return If(oOrder Is Nothing, String.Empty, Mid(oOrder.Action.ToString(), 4))
+            Case "OVSignal" : Return If(Not oPosition Is Nothing, If(oPosition.Quantity < 0, TL("Short"), TL("Long")), If(oOrder Is Nothing, String.Empty, Mid(oOrder.Action.ToString(), 4)))
         End Select
         Dim nStrategy As Integer = If(oPosition Is Nothing, If(oOrder Is Nothing, -1, oOrder.StrategyId), oPosition.StrategyId)
         Dim oStrategy As OmniVest.StrategyInfo = moOmniVest.Accounts.SelectMany(Function(o) o.Strategies).FirstOrDefault(Function(o) o.Id = nStrategy)
@@ -115,6 +119,68 @@ Partial Public Class CVTMain
         moOmniVestPositions = If(oOmniVest.GetOpenPositions(), New List(Of OmniVest.PositionInfo))
         moOmniVestOrders = If(oOmniVest.GetOpenOrders(), New List(Of OmniVest.OrderInfo))
         moOmniVest = oOmniVest
+    End Sub
+
+    Private WithEvents moGeometryTimer As New Timer With {.Interval = 2000}
+    Private ReadOnly mcolGeometry As New List(Of CGeometry)
+
+    ''' <summary>
+    ''' The leading indicator's popup (on the focus list's leading indicator column): it offers to
+    ''' enable the geometry servers while they are off, to disable them while on.
+    ''' </summary>
+    Friend Sub PopupLeadingIndicatorMenu()
+        Dim oPopup As IVTMDIMainUIPopup = CType(moUI, IVTMDIMainUIPopup)
+        oPopup.mnuPopupLeadingIndicatorEnableGeometryServerVisible = modMain.goServerScans Is Nothing
+        oPopup.mnuPopupLeadingIndicatorDisableGeometryServerVisible = Not modMain.goServerScans Is Nothing
+        oPopup.PopupLeadingIndicatorMenu()
+    End Sub
+
+    ''' <summary>
+    ''' The geometry scan servers (004's CGeometryServer over 077's client), at the server settings'
+    ''' address (Database\VTWeb.INI [ServerScans]) with their user, else the data settings' user: the
+    ''' focus list's symbols registered, the transform's measures measured, the leading indicator's
+    ''' column brought up to date as their clocks arrive.
+    ''' </summary>
+    Private Sub ConnectGeometryServer()
+        If Not modMain.goServerScans Is Nothing Then Exit Sub
+        Dim oSettings As CyraLia.frmServerSettings = CType(modMain.goDataServer.UIObject, CyraLia.frmServerSettings)
+        Dim asServers() As String = Nothing, lPort As Long, sUser As String = String.Empty, sPassword As String = String.Empty, nTimeout As Integer
+        oSettings.GetLoginInfo(asServers, lPort, sUser, sPassword, nTimeout)
+        If asServers Is Nothing Then Exit Sub
+        If Len(sUser) = 0 Then CDBUtils.GetNSLogin(sUser, sPassword)
+        ' 077's library: its log (the socket framework's trace).
+        Call New VTMWAPI110.CMWAPILib().InitError("ServerScans.log")
+        Dim oServer As New CGeometryServer With {.UIObject = oSettings}
+        oServer.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1)
+        If Not oServer.Initialize(asServers, CInt(lPort), nTimeout, sUser, sPassword) Then Exit Sub
+        modMain.goServerScans = oServer
+        modMain.goTransform.LoadTransform()
+        For Each tSymbol As tSymbol In AllSymbols()
+            mcolGeometry.Add(oServer.GetReference(String.Empty, tSymbol.sSymbol, tSymbol.sName, tSymbol.sCountry, tSymbol.sExchange, tSymbol.sGroup, tSymbol.nSymbolType))
+        Next
+        moGeometryTimer.Start()
+    End Sub
+
+    Private Sub DisconnectGeometryServer()
+        moGeometryTimer.Stop()
+        If modMain.goServerScans Is Nothing Then Exit Sub
+        For Each oGeometry As CGeometry In mcolGeometry : modMain.goServerScans.FreeReference(oGeometry) : Next
+        mcolGeometry.Clear()
+        modMain.goServerScans.Terminate()
+        modMain.goServerScans = Nothing
+    End Sub
+
+    ''' <summary>The symbol's leading indicator (its composite clock) as the geometry servers measure it.</summary>
+    Friend Function LeadingIndicatorValue(ByVal sSymbol As String) As Object
+        Dim oGeometry As CGeometry = mcolGeometry.FirstOrDefault(Function(o) String.Compare(o.Symbol, sSymbol, True) = 0)
+        Dim fLeading, fTrend As Single, nColor As Integer
+        If oGeometry Is Nothing Then Return String.Empty
+        oGeometry.GetCompClockData(fLeading, fTrend, nColor)
+        Return Math.Round(fLeading, 3)
+    End Function
+
+    Private Sub moGeometryTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles moGeometryTimer.Tick
+        FocusList.RefreshColumn("Comp")
     End Sub
 
 End Class
