@@ -641,7 +641,6 @@ Public Class CSignalWatch
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_DATA, sServiceID & "_Password", sPassword)
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_DATA, "RTService_BatchDownload", bEndOfDay)
         VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
-        moLaunch.InitializeStrategyRunner()
     End Sub
 
     Public Sub SetDataSettings(ByVal nOnDemand As IOTSignalWatch.enuCheckState, ByVal nAllowIntraday As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.SetDataSettings

@@ -1274,7 +1274,10 @@ Partial Public Class CVTMain
         CType(moLaunch, IOTProcessCallback).GetLoginInfo(sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost, nTimeout)
         Dim oForm As New CyraLia.frmDataSettings
         oForm.Initialize(sService, sUser, sPassword, sFeed, goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "RTService_BatchDownload", True))
-        If ShowDialogForm(oForm) = DialogResult.OK Then VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
+        If ShowDialogForm(oForm) = DialogResult.OK Then
+            VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
+            moLaunch.InitializeStrategyRunner()
+        End If
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick

@@ -38,11 +38,11 @@ Public Class MenuTests
         Dim oMain As IxvoNix.mdiMain = Program.Main()
 
         oMain.mnuToolsEnableGeometryServer.PerformClick()
-        Assert.True(modUtilityMain.goGlobals.GeometryServer, LoggedErrors())
+        Assert.NotNull(VTProcess110.modMain.goServerScans)
         Assert.True(CBool(modUtilityMain.goGlobals.goIni.LoadData("Options", "GeometryServer", False)))
 
         oMain.mnuToolsDisableGeometryServer.PerformClick()
-        Assert.False(modUtilityMain.goGlobals.GeometryServer)
+        Assert.Null(VTProcess110.modMain.goServerScans)
     End Sub
 
     <Fact>

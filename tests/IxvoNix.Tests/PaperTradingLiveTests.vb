@@ -10,19 +10,6 @@ Imports VelnoMex
 ''' </summary>
 Public Class PaperTradingLiveTests
 
-    ''' <summary>The next visible window whose title fits (a dialog in its own message loop) is handed to fnFill.</summary>
-    Private Shared Function WhenShown(ByVal fnFits As Func(Of Form, Boolean), ByVal fnFill As Action(Of Form), Optional ByVal bRepeat As Boolean = False) As Timer
-        Dim oTimer As New Timer With {.Interval = 50}
-        AddHandler oTimer.Tick, Sub()
-                                    Dim oForm As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso fnFits(f))
-                                    If oForm Is Nothing Then Exit Sub
-                                    If Not bRepeat Then oTimer.Dispose()
-                                    fnFill(oForm)
-                                End Sub
-        oTimer.Start()
-        Return oTimer
-    End Function
-
     <Fact>
     Public Sub AMarketOrderForAFeedSymbolFillsOnItsLastTick()
         Program.Main()

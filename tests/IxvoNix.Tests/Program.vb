@@ -144,6 +144,19 @@ Friend Module Program
         Return oFound
     End Function
 
+    ''' <summary>The next visible window whose title fits (a dialog in its own message loop) is handed to fnFill.</summary>
+    Friend Function WhenShown(ByVal fnFits As Func(Of Form, Boolean), ByVal fnFill As Action(Of Form), Optional ByVal bRepeat As Boolean = False) As Timer
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oForm As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso fnFits(f))
+                                    If oForm Is Nothing Then Exit Sub
+                                    If Not bRepeat Then oTimer.Dispose()
+                                    fnFill(oForm)
+                                End Sub
+        oTimer.Start()
+        Return oTimer
+    End Function
+
     Friend Function ErrorLog() As String
         Dim sLog As String = Path.Combine(msDir, "VelmeVik.Log")
         Return If(File.Exists(sLog), File.ReadAllText(sLog), "")

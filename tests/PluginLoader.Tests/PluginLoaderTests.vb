@@ -274,6 +274,15 @@ Public Class PluginLoaderTests
 #Region "Issue 39"
 
     ''' <summary>
+    ''' Money Zone 1 offers none of Money Zone 2's indicators under its own name: they are listed
+    ''' only by Money Zone 2's library, under its licence, which nobody holds here.
+    ''' </summary>
+    <Fact>
+    Public Sub MoneyZoneOneOffersNoIndicatorOfMoneyZoneTwo()
+        Assert.DoesNotContain(modSDK.gcolAllIndicatorObjects.Values, Function(o) o.GetType().BaseType.Namespace = "VTMoneyZoneTwo110")
+    End Sub
+
+    ''' <summary>
     ''' Bar 1's high 12 is not passed in the 3 bars after it; the lowest low since, 9.8 on bar 3,
     ''' holds 3 bars: from bar 7 the box is 12 over 9.8, until bar 8 closes above it at 12.4.
     ''' </summary>

@@ -34,10 +34,6 @@ Public Class StrategyRunnerTests
                                      "[SignalsServer]" & vbCrLf & "UploadStrategyURL=http://127.0.0.1:" & oServer.DataPort & "/UploadStrategy.aspx" & vbCrLf)
     End Sub
 
-    ''' <summary>
-    ''' The API is dropped without Disconnect, whose Close of the duplex channel Mono lets run out a
-    ''' minute.
-    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         moAPI.Dispose()
         moFolder.Dispose()

@@ -116,9 +116,25 @@ Public Class TELDARELTests
     End Sub
 
     ''' <summary>
+    ''' A symbol the analytics server doesn't know is refused at once (its fault reaches the client,
+    ''' which reconnects), not left unanswered until the client's timeout.
+    ''' </summary>
+    <Fact>
+    Public Sub UnknownSymbolIsRefusedAtOnce()
+        Dim oAPI As New AnalyticsAPI
+        modOTError.SilentReport = True
+        oAPI.Initialize("trader", "secret", "VelmeVik", "11.0", 30)
+        oAPI.Connect()
+        Dim oWatch As Stopwatch = Stopwatch.StartNew()
+
+        Assert.Null(oAPI.GetSymbolInfo("ZZZZ"))
+        Assert.InRange(oWatch.Elapsed.TotalSeconds, 0, 10)
+        oAPI.Disconnect()
+    End Sub
+
+    ''' <summary>
     ''' As 092's frmAddGroupForSymbol builds a group: connect (through the gateway), the data columns
-    ''' to rank by, the group: the three biggest by market cap of MSFT's sector. The API is dropped
-    ''' without Disconnect, whose two Closes of the duplex channel Mono lets run out a minute each.
+    ''' to rank by, the group: the three biggest by market cap of MSFT's sector.
     ''' </summary>
     <Fact>
     Public Sub BuildGroupReturnsTheGroupOfTheSymbolsSector()
