@@ -80,7 +80,8 @@ Imports ZenveLor
 
     ''' <summary>
     ''' Logs in at the first of asServers' gateways for the geometry service: True once asked; the
-    ''' answer comes with OnLogon, and the symbols referenced are then registered.
+    ''' answer comes with OnLogon. The symbols referenced are registered at once: 077 keeps them and
+    ''' sends them at its logon.
     ''' </summary>
     Public Function Initialize(ByRef asServers() As String, ByVal nPort As Integer, _
     ByVal lTimeOut As Integer, ByVal sUserName As String, ByVal sPassword As String) As Boolean
@@ -99,6 +100,7 @@ Imports ZenveLor
         Try
             moAPI = New VTMWAPI110.CServerScanAPI
             moAPI.Initialize(asServers, nPort, lTimeOut, ObviRia.enuScanService.enuGeometry, sUserName, sPassword)
+            StartProcessing()
             Initialize = True
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -145,6 +147,7 @@ Imports ZenveLor
             StopProcessing()
             If Not moAPI Is Nothing Then moAPI.Terminate()
             moAPI = Nothing
+            mbRequestsAllowed = False
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -280,16 +283,23 @@ Imports ZenveLor
 
     Private Sub OpenHandle(ByVal oGeometry As CGeometry)
         '*****************************************************
-        'Purpose:      The symbol is registered with the servers (once
-        '   logged in), under the handle they give it
+        'Purpose:      The symbol is registered with the servers (077
+        '   sends it once logged in), under the handle 077 gives it
         'Arguments:    The reference
         'Returns:      Nothing
         '*****************************************************
-        If Not mbRequestsAllowed OrElse mcolHandles.ContainsValue(oGeometry) Then Exit Sub
+        If moAPI Is Nothing Then Exit Sub
+        SyncLock mcolHandles
+            If mcolHandles.ContainsValue(oGeometry) Then Exit Sub
+        End SyncLock
+        ' 077 raises its events holding its own lock, which RegisterSymbols takes: it is called
+        ' outside mcolHandles' lock, which the events take.
         Dim alId() As Integer = Nothing
         moAPI.RegisterSymbols(New String() {oGeometry.Symbol}, New String() {oGeometry.Country}, New String() {oGeometry.Exchange}, New enuSymbolType() {oGeometry.SymbolType}, 1, alId)
         oGeometry.Handle = alId(0)
-        mcolHandles(alId(0)) = oGeometry
+        SyncLock mcolHandles
+            mcolHandles(alId(0)) = oGeometry
+        End SyncLock
     End Sub
 
 #End Region
@@ -375,27 +385,40 @@ Imports ZenveLor
         '**********************************************
         'Returns:   Never
         '**********************************************
-        If Not mcolHandles.ContainsKey(oGeometry.Handle) Then Exit Sub
-        If mbRequestsAllowed Then moAPI.UnregisterSymbols(New Integer() {oGeometry.Handle}, 1)
-        mcolHandles.Remove(oGeometry.Handle)
+        SyncLock mcolHandles
+            If Not mcolHandles.ContainsKey(oGeometry.Handle) Then Exit Sub
+            mcolHandles.Remove(oGeometry.Handle)
+        End SyncLock
+        If Not moAPI Is Nothing Then moAPI.UnregisterSymbols(New Integer() {oGeometry.Handle}, 1)
     End Sub
 
-    ''' <summary>Logged in: the symbols referenced are registered; refused, the UI logs why.</summary>
+    ''' <summary>
+    ''' Logged in (077 then sends the symbols registered), or refused: the UI logs why. Raised on
+    ''' 077's threads holding its locks, so nothing here calls 077 back.
+    ''' </summary>
     Private Sub moAPI_OnLogon(ByVal nStatus As ObviRia.enuNSError) Handles moAPI.OnLogon
         mbRequestsAllowed = (nStatus = ObviRia.enuNSError.enuNoError)
-        If mbRequestsAllowed Then
-            StartProcessing()
-        ElseIf Not moUI Is Nothing Then
+        If Not mbRequestsAllowed AndAlso Not moUI Is Nothing Then
             moUI.Log("Geometry server: logon refused (" & nStatus.ToString() & ")")
         End If
     End Sub
+
+    ''' <summary>The reference of a handle 077 reports, Nothing when it was closed meanwhile.</summary>
+    Private Function HandleReference(ByVal lSymbolId As Integer) As CGeometry
+        SyncLock mcolHandles
+            Dim oGeometry As CGeometry = Nothing
+            mcolHandles.TryGetValue(lSymbolId, oGeometry)
+            Return oGeometry
+        End SyncLock
+    End Function
 
     ''' <summary>Each symbol's geometry of the servers' timeframe, by its handle.</summary>
     Private Sub moAPI_OnGeometryChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGeometryData As VTMWAPI110.CGeometryData) Handles moAPI.OnGeometryChange
         mbInEvent = True
         For nIndex As Integer = 0 To oGeometryData.Count - 1
             Dim tGeometry As ObviRia.tGeometry = oGeometryData.GeometryData(nIndex)
-            If mcolHandles.ContainsKey(tGeometry.lSymbolId) Then mcolHandles(tGeometry.lSymbolId).SetGeometryDataPC(nPeriodicity, nCompression, _
+            Dim oGeometry As CGeometry = HandleReference(tGeometry.lSymbolId)
+            If Not oGeometry Is Nothing Then oGeometry.SetGeometryDataPC(nPeriodicity, nCompression, _
                 tGeometry.nHeight, tGeometry.nTrailHeight, tGeometry.byRadius, tGeometry.byBodyColor, tGeometry.byRoofColor, True)
         Next
         mbInEvent = False
@@ -408,10 +431,11 @@ Imports ZenveLor
     Private Sub moAPI_OnSymbolClockChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oClockData As VTMWAPI110.CSymbolClockData) Handles moAPI.OnSymbolClockChange
         For nIndex As Integer = 0 To oClockData.Count - 1
             Dim tClock As ObviRia.tSymbolClock = oClockData.ClockData(nIndex)
-            If Not mcolHandles.ContainsKey(tClock.lSymbolId) Then Continue For
+            Dim oGeometry As CGeometry = HandleReference(tClock.lSymbolId)
+            If oGeometry Is Nothing Then Continue For
             Dim nColor As Integer = If(goTransform Is Nothing, 0, goTransform.ClockColor(tClock.fClockLeading))
-            mcolHandles(tClock.lSymbolId).SetClockDataPC(nPeriodicity, nCompression, tClock.fClockLeading, tClock.fClockTrend, nColor)
-            mcolHandles(tClock.lSymbolId).SetCompClockData(tClock.fClockLeading, tClock.fClockTrend, nColor)
+            oGeometry.SetClockDataPC(nPeriodicity, nCompression, tClock.fClockLeading, tClock.fClockTrend, nColor)
+            oGeometry.SetCompClockData(tClock.fClockLeading, tClock.fClockTrend, nColor)
         Next
     End Sub
 
@@ -458,9 +482,13 @@ Imports ZenveLor
         'Replace:   None known
         '**********************************************
         Dim oGeometry As CGeometry
+        Dim aoOpen() As CGeometry
 
-
-        For Each oGeometry In mcolHandles.Values
+        ' CloseHandle removes each from mcolHandles: the loop walks a copy.
+        SyncLock mcolHandles
+            aoOpen = mcolHandles.Values.ToArray()
+        End SyncLock
+        For Each oGeometry In aoOpen
             ' ProcessMajor names each symbol as it is being closed.
             goProcess.ProcessMajor = "Closing Geometry requests (disconnected): " & oGeometry.Symbol
             CloseHandle(oGeometry)

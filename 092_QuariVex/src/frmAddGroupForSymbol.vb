@@ -464,6 +464,8 @@ Public Class frmAddGroupForSymbol
         ' the translated "Weight".
         If iMethod = -2 Then sMethodAbbreviation = "Beta"
         If iMethod = -3 Then sMethodAbbreviation = "Relative Strength"
+        ' A symbol the server doesn't know has no industry (the lists show their plain captions).
+        If mSymbolInfo Is Nothing AndAlso sSearchLimit <> "market" Then sSearchLimit = "(N/A)"
 
         Select Case sSearchLimit
 

@@ -165,6 +165,26 @@ Public Class ServiceClientTests
     End Sub
 
     ''' <summary>
+    ''' A symbol the analytics server doesn't know (the example's ACME) has no industry: the window
+    ''' still opens, its group name saying so.
+    ''' </summary>
+    <Fact>
+    Public Sub BuildGroupForAnUnknownSymbolNamesNoIndustry()
+        StartServer("AnalyticsServer.exe", "AnalyticsPort")
+        FocusList().CurrentCell = ACME().Cells("Symbol")
+        Dim sName As String = Nothing
+        WhenShown(Function(f) TypeOf f Is QuariVex.frmAddGroupForSymbol, Sub(f)
+                                                                             sName = Ctl(f, "txtGroupName").Text
+                                                                             CType(Ctl(f, "cmdCancel"), Button).PerformClick()
+                                                                         End Sub)
+
+        Converted().mnuPopupAddCorrelatedGroupClick()
+
+        Assert.Equal("ACME - (N/A) (Correlation DAY)", sName)
+        Assert.DoesNotContain("ConstructIndustryGroupName", ErrorLog())
+    End Sub
+
+    ''' <summary>
     ''' The focus list's OmniVest columns: the account of the data settings' user on the OmniVest
     ''' server, its position in ACME (shares, side) and the strategy it follows.
     ''' </summary>
