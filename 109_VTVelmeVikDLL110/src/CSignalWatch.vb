@@ -244,8 +244,15 @@ Public Class CSignalWatch
         Return VTProcess110.modMain.goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, oNotify)
     End Function
 
+    ''' <summary>The data server's object of the symbol, with the symbol's data source (as a chart's), so that a feed's symbol can ask the feed for its bars.</summary>
     Public Function GetDataReferenceEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal oNotify As IOTDataNotify, ByVal oNotifyTicks As IOTDataNotifyTicks) As IOTRTData Implements IOTSignalWatch.GetDataReferenceEx
-        Return VTProcess110.modMain.goDataServer.GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
+        Dim oData As VTProcess110.CRTData = VTProcess110.modMain.goDataServer.GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
+        If Not oData Is Nothing AndAlso Len(oData.DataSource) = 0 AndAlso Not goWorld Is Nothing Then
+            Dim sDataSource As String = String.Empty, sDataPath As String = String.Empty
+            CType(goWorld, CWorld).GetDataSource(sSymbol, sDataSource, sDataPath)
+            oData.SetDataSource(sDataSource, sDataPath)
+        End If
+        Return oData
     End Function
 
     Public Sub FreeDataReference(ByVal oData As IOTRTData, ByVal oNotify As IOTDataNotify) Implements IOTSignalWatch.FreeDataReference
@@ -369,22 +376,26 @@ Public Class CSignalWatch
         goGlobals.gdbProfile.Execute("SELECT * INTO [" & sTableName & "] FROM [FocusList] WHERE [NVIndustry] = '" & SQLFixup(sListName) & "' OR '" & SQLFixup(sListName) & "' = ''")
     End Sub
 
+    ''' <summary>A chart book page: a folder of ChartBooks\ holding its charts' list (Charts.txt).</summary>
+    Friend Shared Function PageFolder(ByVal sPageName As String) As String
+        Return IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+    End Function
+
     Public Function CreatePage(ByVal sPageName As String) As Boolean Implements IOTSignalWatch.CreatePage
-        ' A chart book page: a folder of ChartBooks\ holding its charts' list.
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If IO.Directory.Exists(sPage) Then Return False
         IO.Directory.CreateDirectory(sPage)
         Return True
     End Function
 
     Public Sub DeletePage(ByVal sPageName As String) Implements IOTSignalWatch.DeletePage
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If IO.Directory.Exists(sPage) Then IO.Directory.Delete(sPage, True)
     End Sub
 
     Public Function AddChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As ZenveLor.enuPeriodicity, ByVal nCompression As Short, ByVal nChartWidth As Short, ByVal nChartHeight As Short, ByVal nNumBars As Integer) As Boolean Implements IOTSignalWatch.AddChart
         ' A chart of the symbol joins the page (and opens).
-        Dim sPage As String = IO.Path.Combine(VelnoMex.modAppUtils.AppPath, "ChartBooks", sPageName)
+        Dim sPage As String = PageFolder(sPageName)
         If Not IO.Directory.Exists(sPage) Then Return False
         IO.File.AppendAllText(IO.Path.Combine(sPage, "Charts.txt"), sSymbol & "," & CInt(nPeriodicity) & "," & nCompression & "," & nNumBars & vbCrLf)
         Dim tSymbol As tSymbol
@@ -690,9 +701,11 @@ Public Class CSignalWatch
 
     Public Sub GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As ZenveLor.enuSignals, ByRef anPatternsLong() As ZenveLor.enuPatternDirection, ByRef asStrategiesLong() As String, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As ZenveLor.enuSignals, ByRef anPatternsShort() As ZenveLor.enuPatternDirection, ByRef asStrategiesShort() As String, ByRef bUseSecondList As Boolean) Implements IOTSignalWatch.GetCurrentSignalsAndPatterns
         ' The focus list's symbols with a long or short signal of the best strategy in the main
-        ' timeframe (the strategy's focus list table).
+        ' timeframe (the strategy's focus list table; with no best strategy, the one the analysis
+        ' writes for all strategies).
         Dim colLong As New List(Of tSymbol), colShort As New List(Of tSymbol)
-        Dim colSignals As Dictionary(Of String, Integer) = CType(goWorld, CWorld).StrategySignals(goVote.BestStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        Dim sStrategy As String = If(Len(goVote.BestStrategy) > 0, goVote.BestStrategy, "All Strategies")
+        Dim colSignals As Dictionary(Of String, Integer) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
         Dim atAll() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atAll) - 1
             Dim nSignal As Integer
@@ -702,8 +715,8 @@ Public Class CSignalWatch
         atSymbolsLong = colLong.ToArray() : atSymbolsShort = colShort.ToArray()
         ReDim anSignalsLong(colLong.Count - 1) : ReDim anPatternsLong(colLong.Count - 1) : ReDim asStrategiesLong(colLong.Count - 1)
         ReDim anSignalsShort(colShort.Count - 1) : ReDim anPatternsShort(colShort.Count - 1) : ReDim asStrategiesShort(colShort.Count - 1)
-        For nIndex As Integer = 0 To colLong.Count - 1 : anSignalsLong(nIndex) = enuSignals.enuSignalsLong : asStrategiesLong(nIndex) = goVote.BestStrategy : Next
-        For nIndex As Integer = 0 To colShort.Count - 1 : anSignalsShort(nIndex) = enuSignals.enuSignalsShort : asStrategiesShort(nIndex) = goVote.BestStrategy : Next
+        For nIndex As Integer = 0 To colLong.Count - 1 : anSignalsLong(nIndex) = enuSignals.enuSignalsLong : asStrategiesLong(nIndex) = sStrategy : Next
+        For nIndex As Integer = 0 To colShort.Count - 1 : anSignalsShort(nIndex) = enuSignals.enuSignalsShort : asStrategiesShort(nIndex) = sStrategy : Next
         bUseSecondList = False
     End Sub
 

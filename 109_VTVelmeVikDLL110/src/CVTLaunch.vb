@@ -111,6 +111,7 @@ Partial Public Class CVTLaunch
             If Not StartLibraries() Then Return False
 
             moMain = New CVTMain(Me, oUI)
+            If Not masPrivoTraMethods Is Nothing Then UpdatePrivoTraUI(masPrivoTraMethods)
             ' From here the window's menus, timers and events reach the object.
             oLib.Init(moMain)
             If Not moMain.Start() Then Return False
@@ -197,6 +198,9 @@ Partial Public Class CVTLaunch
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
         goEasySetupManager.Load(AppPath & "EasySetups")
+        ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
+        goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
+        goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
@@ -282,9 +286,12 @@ Partial Public Class CVTLaunch
         oDataServer.InitializeDataFeedSettings()
     End Sub
 
-    ''' <summary>Where the OmniData history and lists are kept.</summary>
+    ''' <summary>
+    ''' Where the OmniData history and lists are kept: DALRIZA.INI's [OmniData] Path, else the OmniData
+    ''' folder beside the program folder, as the data maintenance (044) finds it.
+    ''' </summary>
     Friend Function OmniDataPath() As String
-        Dim sPath As String = AppPath & "OmniData"
+        Dim sPath As String = CIni.LoadStringFromIni(QuariVex.GetDalrizaIniFile(), "OmniData", "Path", Path.Combine(Path.GetDirectoryName(AppPath.TrimEnd("\"c)), "OmniData"))
         Directory.CreateDirectory(sPath)
         Return sPath
     End Function

@@ -39,11 +39,9 @@ Public Class ServiceClientTests
         Next
     End Sub
 
-    ''' <summary>A setting of Database\VTWeb.INI (which some of the code spells VTWeb.ini).</summary>
+    ''' <summary>A setting of Database\VTWeb.INI.</summary>
     Private Shared Sub SaveWeb(ByVal sSection As String, ByVal sKey As String, ByVal sValue As String)
-        For Each sFile As String In {"VTWeb.INI", "VTWeb.ini"}
-            CIni.SaveStringToIni(Path.Combine(msDir, "Database", sFile), sSection, sKey, sValue)
-        Next
+        CIni.SaveStringToIni(Path.Combine(msDir, "Database", "VTWeb.INI"), sSection, sKey, sValue)
     End Sub
 
     Public Sub New()
