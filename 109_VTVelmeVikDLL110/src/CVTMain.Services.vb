@@ -155,10 +155,16 @@ Partial Public Class CVTMain
         If Not oServer.Initialize(asServers, CInt(lPort), nTimeout, sUser, sPassword) Then Exit Sub
         modMain.goServerScans = oServer
         modMain.goTransform.LoadTransform()
-        For Each tSymbol As tSymbol In AllSymbols()
-            mcolGeometry.Add(oServer.GetReference(String.Empty, tSymbol.sSymbol, tSymbol.sName, tSymbol.sCountry, tSymbol.sExchange, tSymbol.sGroup, tSymbol.nSymbolType))
-        Next
+        ReferenceGeometry()
         moGeometryTimer.Start()
+    End Sub
+
+    ''' <summary>The focus list's symbols (those added meanwhile too) registered with the geometry servers.</summary>
+    Private Sub ReferenceGeometry()
+        For Each tSymbol As tSymbol In AllSymbols()
+            If mcolGeometry.Any(Function(o) String.Compare(o.Symbol, tSymbol.sSymbol, True) = 0) Then Continue For
+            mcolGeometry.Add(modMain.goServerScans.GetReference(String.Empty, tSymbol.sSymbol, tSymbol.sName, tSymbol.sCountry, tSymbol.sExchange, tSymbol.sGroup, tSymbol.nSymbolType))
+        Next
     End Sub
 
     Private Sub DisconnectGeometryServer()
@@ -180,6 +186,8 @@ Partial Public Class CVTMain
     End Function
 
     Private Sub moGeometryTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles moGeometryTimer.Tick
+        If modMain.goServerScans Is Nothing Then Exit Sub
+        ReferenceGeometry()
         FocusList.RefreshColumn("Comp")
     End Sub
 

@@ -170,6 +170,7 @@ Public Class ServiceClientTests
     Public Sub BuildGroupForAnUnknownSymbolNamesNoIndustry()
         StartServer("AnalyticsServer.exe", "AnalyticsPort")
         FocusList().CurrentCell = ACME().Cells("Symbol")
+        Dim sLog As String = Path.Combine(msDir, "VelmeVik.Log"), nLog As Integer = ErrorLog().Length
         Dim sName As String = Nothing
         WhenShown(Function(f) TypeOf f Is QuariVex.frmAddGroupForSymbol, Sub(f)
                                                                              sName = Ctl(f, "txtGroupName").Text
@@ -178,8 +179,12 @@ Public Class ServiceClientTests
 
         Converted().mnuPopupAddCorrelatedGroupClick()
 
+        ' The client logs the server's refusal, which the tests that read the whole log don't expect.
+        Dim sAdded As String = ErrorLog().Substring(nLog)
+        File.WriteAllText(sLog, ErrorLog().Substring(0, nLog))
         Assert.Equal("ACME - (N/A) (Correlation DAY)", sName)
-        Assert.DoesNotContain("ConstructIndustryGroupName", ErrorLog())
+        Assert.Contains("Symbol ACME not found", sAdded)
+        Assert.DoesNotContain("ConstructIndustryGroupName", sAdded)
     End Sub
 
     ''' <summary>
