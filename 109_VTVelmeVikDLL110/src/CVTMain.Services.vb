@@ -121,6 +121,13 @@ Partial Public Class CVTMain
         moOmniVest = oOmniVest
     End Sub
 
+    ''' <summary>The OmniVest connection ended (its keep-alive thread would keep the program running).</summary>
+    Private Sub DisconnectOmniVest()
+        If moOmniVest Is Nothing Then Exit Sub
+        moOmniVest.Dispose()
+        moOmniVest = Nothing
+    End Sub
+
     Private WithEvents moGeometryTimer As New Timer With {.Interval = 2000}
     Private ReadOnly mcolGeometry As New List(Of CGeometry)
 

@@ -241,6 +241,7 @@ Partial Public Class CVTMain
             Next
             mcolWindows.Clear()
             If Not goBrokerManager Is Nothing Then goBrokerManager.Shutdown()
+            DisconnectOmniVest()
             If Not modMain.goDataServer Is Nothing Then modMain.goDataServer.CloseConnection()
             ' The OmniData library the start initialized: its thread pool's monitor thread would keep the process alive.
             Call New QuariVex.CNSDataLib().Terminate()

@@ -207,6 +207,8 @@ Public Class ServiceClientTests
             Converted().mnuPopupColumnsOVSharesClick()
             Converted().mnuPopupColumnsOVSignalClick()
             Converted().mnuPopupColumnsOVStrategyClick()
+            ' The connection ends as at the program's close (its keep-alive thread would outlive the tests).
+            GetType(VTVelmeVikDLL110.CVTMain).GetMethod("DisconnectOmniVest", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Converted(), Nothing)
         End Try
     End Sub
 

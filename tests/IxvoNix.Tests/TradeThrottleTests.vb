@@ -23,6 +23,8 @@ Public Class TradeThrottleTests
         Dim sDefault As String = oBroker.DefaultAccount.AccountName
         oBroker.SetDefaultAccount("Paper Account")
         Assert.Equal(100000.0, oBroker.DefaultAccount.CurrentEquity)
+        ' (Orders other tests placed in the account before are left out.)
+        Dim asBefore() As String = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Select(Function(o) o.Token).ToArray()
         ' ACME's long signal in the analysis' all-strategies table (made when no analysis made it yet).
         Const TABLE As String = "[FocusList_All Strategies_2_1]"
         Dim bTable As Boolean = goGlobals.gdbProfile.TableDefs.Cast(Of DAO.TableDef)().Any(Function(o) String.Compare(o.Name, "FocusList_All Strategies_2_1", True) = 0)
@@ -55,7 +57,7 @@ Public Class TradeThrottleTests
             oThrottle.cmdTrade.PerformClick()
             oTimer.Dispose()
             Assert.Equal("Trade Throttle Trades: Paper Account", sShown)
-            Dim colOrders As List(Of IOrder) = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Where(Function(o) o.AccountName = "Paper Account").ToList()
+            Dim colOrders As List(Of IOrder) = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Where(Function(o) o.AccountName = "Paper Account" AndAlso Not asBefore.Contains(o.Token)).ToList()
             Assert.Equal({"ACME 168"}, colOrders.Select(Function(o) o.Symbol & " " & o.Quantity).ToArray())
             Assert.Equal(sErrors, LoggedErrors())
         Finally
