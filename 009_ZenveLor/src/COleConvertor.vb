@@ -212,11 +212,15 @@ Public Class COleConvertor
 
         Public Function IPictureDispFromCursor(ByVal oCursor As Cursor) As stdole.IPictureDisp
             ' An ExternalException from the cursor conversion yields a new, empty StdPicture, so
-            ' callers receive an object instead of an exception.
+            ' callers receive an object instead of an exception. Mono has no OLE pictures (the
+            ' conversion is not implemented): the cursor's own handle stands in, so the form that
+            ' takes the picture shows the plain cursor.
             Try
                 Return DirectCast(AxHost.GetIPictureFromCursor(oCursor), stdole.IPictureDisp)
             Catch ex As ExternalException
                 Return DirectCast(New stdole.StdPicture, stdole.IPictureDisp)
+            Catch ex As NotImplementedException
+                Return New OleAut.StdPicture(oCursor.Handle.ToInt32(), OleAut.StdPicture.PictureTypeIcon, oCursor.Size.Width * 2540 \ 96, oCursor.Size.Height * 2540 \ 96)
             End Try
         End Function
 
