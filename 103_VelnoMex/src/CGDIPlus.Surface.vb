@@ -173,8 +173,12 @@ Partial Public Class CGDIPlus
         moGraphics = Nothing
     End Sub
 
-    ''' <summary>A button pressed on the surface goes to the first graph under it that takes it.</summary>
+    ''' <summary>
+    ''' A button pressed on the surface goes to the first graph under it that takes it. The surface
+    ''' takes the focus, as a clicked window does, so the wheel and the keys come to it.
+    ''' </summary>
     Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
+        IOTPicture_AsyncSetFocus(0)
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
             If oGraph.MouseDown(nButton, nShift, fX, fY, 0, 0, Width, Height) Then
                 moSelectedGraph = oGraph
