@@ -226,7 +226,7 @@ Partial Public Class CChart
 #End Region
 
 #Region "Private Events"
-    Private Sub moTemplate_Apply(ByVal bRender As Boolean)
+    Private Sub moTemplate_Apply(ByVal bRender As Boolean) Handles moTemplate.Apply
         Dim sNativeStack As String = String.Empty
         Try
             ' the Template wants us to apply
@@ -245,7 +245,7 @@ Partial Public Class CChart
         End Try
     End Sub
 
-    Private Sub moTemplate_SavePlotsToTemplate()
+    Private Sub moTemplate_SavePlotsToTemplate() Handles moTemplate.SavePlotsToTemplate
         Dim sNativeStack As String = String.Empty
         Try
             SavePlotsToTemplate()

@@ -614,7 +614,7 @@ Public Class CChartTemplateMgr
                 sPath = VelnoMex.modAppUtils.AppPath & "\ChartTemplates"
             End If
 
-            sPath = sPath & "\" & sCopyToFile & ".vtd"
+            sPath = System.IO.Path.Combine(sPath, sCopyToFile & ".vtd")
             Call oNewTemplate.SaveAs(sPath, "Ini")
             ' The clone's Name must not already be a key in the list. The file is written first,
             ' and SortedList.Add throws on a duplicate.

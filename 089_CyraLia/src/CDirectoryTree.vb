@@ -421,8 +421,9 @@ Partial Public Class CDirectoryTree
 			' same.
 			If sPath.Chars(sPath.Length - 1) <> "\"c Then sPath = sPath & "\"
 			' Both slashes separate folders (the file system's paths come back with "/" on Mono,
-			' the program builds them with "\"), and a folder's path may end with one or not.
-			If String.Compare(oRoot.FullPath.Replace("/"c, "\"c).TrimEnd("\"c), sPath.Replace("/"c, "\"c).TrimEnd("\"c), True) = 0 Then
+			' the program builds them with "\"), a folder's path may end with one or not, and a
+			' doubled one (the program folder's path ends with one) counts once.
+			If String.Compare(oRoot.FullPath.Replace("/"c, "\"c).Replace("\\", "\").TrimEnd("\"c), sPath.Replace("/"c, "\"c).Replace("\\", "\").TrimEnd("\"c), True) = 0 Then
 				
 				DirectoryItem = oRoot
 				Exit Function

@@ -180,6 +180,8 @@ Partial Public Class CVTLaunch
         moCoreLib.InitError(AppPath, LOG_FILE, moBusy, moBusy)
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
+        ' New charts take the default template: the shipped one until the user chooses another.
+        If Len(moChartTemplateMgr.DefaultTemplate) = 0 AndAlso Not moChartTemplateMgr.GetTemplate("Default", False) Is Nothing Then moChartTemplateMgr.DefaultTemplate = "Default"
         goEasySetupManager.Load(AppPath & "EasySetups")
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile

@@ -131,8 +131,20 @@ Partial Public Class CVTMain
         For nChart As Integer = 1 To nCharts
             Dim sSymbol As String = goProfileIni.LoadData(INI_SECT_CHARTS, "Symbol" & nChart, "")
             If Len(sSymbol) > 0 AndAlso ResolveSymbol(sSymbol, tSymbol) Then
-                OpenChart(tSymbol, CType(goProfileIni.LoadData(INI_SECT_CHARTS, "Periodicity" & nChart, CInt(enuPeriodicity.enuPeriodDaily)), enuPeriodicity),
+                Dim oWindow As CChartWindow = OpenChart(tSymbol, CType(goProfileIni.LoadData(INI_SECT_CHARTS, "Periodicity" & nChart, CInt(enuPeriodicity.enuPeriodDaily)), enuPeriodicity),
                           CShort(goProfileIni.LoadData(INI_SECT_CHARTS, "Compression" & nChart, 1)))
+                ' The chart's template as it was left: a template of the manager, or its own (custom) one.
+                Dim sTemplate As String = goProfileIni.LoadData(INI_SECT_CHARTS, "Template" & nChart, "")
+                Dim oTemplate As CyraLia.CChartTemplate = Nothing
+                If String.Compare(sTemplate, "Custom", True) = 0 Then
+                    oTemplate = moLaunch.moChartTemplateMgr.CreateCustomTemplate(goProfile.ProfileDatabase, "ChartTemplate" & nChart)
+                ElseIf Len(sTemplate) > 0 Then
+                    oTemplate = moLaunch.moChartTemplateMgr.GetTemplate(sTemplate, False)
+                End If
+                If Not oTemplate Is Nothing Then
+                    oWindow.Chart.Template = oTemplate
+                    oWindow.Chart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+                End If
             End If
         Next
         If mcolWindows.Count = 0 Then
@@ -151,6 +163,10 @@ Partial Public Class CVTMain
             goProfileIni.SaveData(INI_SECT_CHARTS, "Symbol" & nChart, oWindow.Symbol.sSymbol)
             goProfileIni.SaveData(INI_SECT_CHARTS, "Periodicity" & nChart, CInt(oWindow.Periodicity))
             goProfileIni.SaveData(INI_SECT_CHARTS, "Compression" & nChart, CInt(oWindow.Compression))
+            Dim oTemplate As CyraLia.CChartTemplate = oWindow.Chart.Template
+            If oTemplate Is Nothing Then Continue For
+            goProfileIni.SaveData(INI_SECT_CHARTS, "Template" & nChart, oTemplate.Name)
+            If oTemplate.Custom Then oTemplate.SaveEx(New CIni(goProfile.ProfileDatabase, "ChartTemplate" & nChart))
         Next
         goProfileIni.SaveData(INI_SECT_CHARTS, "Count", nChart)
     End Sub
@@ -182,6 +198,10 @@ Partial Public Class CVTMain
         mnNextWindowID += 1S
         Dim oWindowInfo As IWindowInfo = moUI.CreateDirectXForm(nWindowID, tSymbol.sSymbol)
         Dim oWindow As New CChartWindow(nWindowID, oWindowInfo)
+        ' A new chart shows the default template (the manager's, kept in its file).
+        Dim oTemplate As CyraLia.CChartTemplate = CyraLia.CChartTemplateMgr.GetChartTemplate()
+        If Not oTemplate Is Nothing Then oWindow.Chart.Template = oTemplate
+        oWindow.Chart.ApplyTemplate(False, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
         mcolWindows(nWindowID) = oWindow
         oWindow.Attach(oWindowInfo.Handle)
         moActive = oWindow
