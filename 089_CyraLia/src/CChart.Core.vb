@@ -716,15 +716,22 @@ Partial Public Class CChart
             mbSizingPanes = True
             Return True
         End If
+        ' The template button drops down the templates.
+        If mbTemplateDropdownVisible AndAlso WithinArea(enuChartArea.enuChartAreaTemplate, fX, fY, False) AndAlso Not moChartMenuEvents Is Nothing Then
+            moChartMenuEvents.RightClick(IGalmeLiaMenuEvents.enuChartRightClick.enuChartRightClickTemplates, fX, fY)
+            Return True
+        End If
         If HandleDeleteGraph(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
         If HandleNewGraph(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
-        If HandleSelectGraph(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
-        If HandleSelectPlot(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
-        If nArea = enuChartArea.enuChartAreaSignals Then ProcessMouseDownInSignalsArea(nButton, nShift)
+        ' A right click selects the drawing or plot under it, then shows the chart's menu for it.
+        Dim bSelected As Boolean = HandleSelectGraph(nArea, nButton, nShift, fX, fY, tgScale) OrElse HandleSelectPlot(nArea, nButton, nShift, fX, fY, tgScale)
         If nButton = enuMouseButtons.enuRightButton Then
             mbWasRightClicked = True
             If Not moChartMenuEvents Is Nothing Then moChartMenuEvents.RightClick(IGalmeLiaMenuEvents.enuChartRightClick.enuChartRightClickMain, fX, fY)
+            Return True
         End If
+        If bSelected Then Return True
+        If nArea = enuChartArea.enuChartAreaSignals Then ProcessMouseDownInSignalsArea(nButton, nShift)
         Return False
     End Function
 

@@ -106,6 +106,7 @@ Partial Public Class frmOptions
                 nEditChartBehaviour = CChartTemplateMgr.enuEditChart.EditChartAsk
         End Select
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "EditChartBehaviour", nEditChartBehaviour)
+        goChartTemplateMgr.EditChartBehaviour = nEditChartBehaviour
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, INI_ITEM_AUTOCHARTTEMPLATE, chkAutomaticChartTemplate.Checked)
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "AutoAdjustMargin", chkAutoAdjustMargin.Checked)
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "SynchCrossHairs", chkSyncChrosshairs.Checked)

@@ -181,6 +181,7 @@ Partial Public Class CVTLaunch
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
         ' New charts take the default template: the shipped one until the user chooses another.
+        moChartTemplateMgr.EditChartBehaviour = CType(goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "EditChartBehaviour", CInt(moChartTemplateMgr.EditChartBehaviour)), CyraLia.CChartTemplateMgr.enuEditChart)
         If Len(moChartTemplateMgr.DefaultTemplate) = 0 AndAlso Not moChartTemplateMgr.GetTemplate("Default", False) Is Nothing Then moChartTemplateMgr.DefaultTemplate = "Default"
         goEasySetupManager.Load(AppPath & "EasySetups")
 

@@ -202,6 +202,7 @@ Partial Public Class CVTMain
         Dim oTemplate As CyraLia.CChartTemplate = CyraLia.CChartTemplateMgr.GetChartTemplate()
         If Not oTemplate Is Nothing Then oWindow.Chart.Template = oTemplate
         oWindow.Chart.ApplyTemplate(False, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+        CType(oWindow.Chart, IGalmeLia).SetMenuEvent(Me)
         mcolWindows(nWindowID) = oWindow
         oWindow.Attach(oWindowInfo.Handle)
         moActive = oWindow

@@ -48,4 +48,51 @@ Public Class ChartMouseTests
         CloseChart(oWindow)
     End Sub
 
+    ''' <summary>A right click on the price shows the chart's menu; Add Indicator plots the indicator in the chart's own template.</summary>
+    <Fact>
+    Public Sub ARightClickShowsTheChartsMenuWhoseIndicatorIsPlotted()
+        Dim oWindow As Object = OpenChart("ACME")
+        Dim nID As Short = CShort(Member(oWindow, "WindowID"))
+        Converted().FormMouseDown(nID, 2S, 0S, 300.0F, 150.0F)
+        Converted().FormMouseUp(nID, 2S, 0S, 300.0F, 150.0F)
+        Dim oMenu As VelnoMex.CContextMenu = CType(Member(Converted(), "moChartMenu"), VelnoMex.CContextMenu)
+        Assert.True(WaitFor(Function() oMenu.Menu("mnuAddAlert") IsNot Nothing AndAlso oMenu.Menu("mnuAddAlert").Owner.Visible, 3))
+        Dim oMACD As ToolStripItem = Items(oMenu.Menu("mnuAddIndicator").DropDownItems).First(Function(o) o.Text = "&MACD")
+        oMACD.PerformClick()
+        Dim oTemplate As CyraLia.CChartTemplate = Chart(oWindow).Template
+        Dim oPlots As New CyraLia.CPlotTemplateCollectionCore
+        oTemplate.GetPlots(oPlots)
+        Assert.True(Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("MACD"))))
+        Assert.True(oTemplate.Custom)
+        CloseChart(oWindow)
+    End Sub
+
+    ''' <summary>A click on the chart's Template button asks for the templates' menu (the launcher shows it).</summary>
+    <Fact>
+    Public Sub TheTemplateButtonAsksForTheTemplatesMenu()
+        Dim oWindow As Object = OpenChart("ACME")
+        Dim oChart As CyraLia.CChart = Chart(oWindow)
+        Dim tButton As Drawing.Point = (From x In Enumerable.Range(0, 100) From y In Enumerable.Range(0, 40)
+                                        Where oChart.WithinArea(CyraLia.CChart.enuChartArea.enuChartAreaTemplate, x * 2, y, False) Select New Drawing.Point(x * 2, y)).First()
+        Dim oMenus As New MenuRequests
+        CType(oChart, IGalmeLia).SetMenuEvent(oMenus)
+        Dim nID As Short = CShort(Member(oWindow, "WindowID"))
+        Converted().FormMouseDown(nID, 1S, 0S, tButton.X, tButton.Y)
+        Converted().FormMouseUp(nID, 1S, 0S, tButton.X, tButton.Y)
+        Assert.Equal({IGalmeLiaMenuEvents.enuChartRightClick.enuChartRightClickTemplates}, oMenus.colRequests.ToArray())
+        CloseChart(oWindow)
+    End Sub
+
+    Private Shared Function Items(ByVal colItems As ToolStripItemCollection) As IEnumerable(Of ToolStripItem)
+        Return colItems.OfType(Of ToolStripMenuItem)().SelectMany(Function(o) {CType(o, ToolStripItem)}.Concat(Items(o.DropDownItems)))
+    End Function
+
+    Private Class MenuRequests
+        Implements IGalmeLiaMenuEvents
+        Friend ReadOnly colRequests As New List(Of IGalmeLiaMenuEvents.enuChartRightClick)
+        Public Sub RightClick(ByVal nMenu As IGalmeLiaMenuEvents.enuChartRightClick, ByVal fX As Single, ByVal fY As Single) Implements IGalmeLiaMenuEvents.RightClick
+            colRequests.Add(nMenu)
+        End Sub
+    End Class
+
 End Class
