@@ -588,8 +588,10 @@ Partial Public Class CChart
 
         nFormat = enuTextFormat.enuTextFormatRight Or enuTextFormat.enuTextFormatVCenter Or TIIf(mbScaleAtLeft = True, enuTextFormat.enuTextFormatLeft, enuTextFormat.enuTextFormatRight)
 
-        ' On any of these exits the function returns 0 and mfMaxPriceScaleWidth is left as it was.
-        If (matScales(enuChartArea.enuChartAreaPriceScale).tDevScale.fWidth < mfSMALLESTWIDTH) Or (matScales(enuChartArea.enuChartAreaPriceScale).tDevScale.fHeight < 75) Or (fFontHeight = 0) Or (fMax <= fMin) Then Exit Function
+        ' On any of these exits the function returns 0 and mfMaxPriceScaleWidth is left as it was:
+        ' a chart too narrow, a scale too low (its device height runs upwards, so it is negative),
+        ' no font, no price range.
+        If (matScales(enuChartArea.enuChartAreaZMin).tDevScale.fWidth < mfSMALLESTWIDTH) Or (Math.Abs(matScales(enuChartArea.enuChartAreaPriceScale).tDevScale.fHeight) < 75) Or (fFontHeight = 0) Or (fMax <= fMin) Then Exit Function
 
         ' A log scale needs both a range wider than a factor of ten and log mode on the price
         ' area. A min of 5 with a max of 60 qualifies. With a negative min, fMax alone is compared

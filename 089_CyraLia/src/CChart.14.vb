@@ -287,7 +287,8 @@ Public Partial Class CChart
 
         End If
 
-        If matScales(enuChartArea.enuChartAreaPlot).tDevScale.fHeight < 100 Then
+        ' The price area's device height runs upwards (it is negative).
+        If Math.Abs(matScales(enuChartArea.enuChartAreaPlot).tDevScale.fHeight) < 100 Then
             Exit Function
         End If
 
@@ -630,7 +631,7 @@ Public Partial Class CChart
         ElseIf Not mbShowVolumeData Then
             Exit Function
 
-        ElseIf matScales(enuChartArea.enuChartAreaPlot).tDevScale.fWidth < mfSMALLESTWIDTH Or matScales(enuChartArea.enuChartAreaPlot).tDevScale.fHeight < mfSMALLESTHEIGHT Then
+        ElseIf matScales(enuChartArea.enuChartAreaPlot).tDevScale.fWidth < mfSMALLESTWIDTH Or Math.Abs(matScales(enuChartArea.enuChartAreaPlot).tDevScale.fHeight) < mfSMALLESTHEIGHT Then
             Exit Function
         End If
 

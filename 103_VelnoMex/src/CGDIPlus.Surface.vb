@@ -680,8 +680,12 @@ Partial Public Class CGDIPlus
         Dim oFormat As New StringFormat
         If (nFormat And enuTextFormat.enuTextFormatHCenter) <> 0 Then oFormat.Alignment = StringAlignment.Center
         If (nFormat And enuTextFormat.enuTextFormatRight) <> 0 Then oFormat.Alignment = StringAlignment.Far
-        If (nFormat And enuTextFormat.enuTextFormatVCenter) <> 0 Then oFormat.LineAlignment = StringAlignment.Center
-        If (nFormat And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far
+        ' As DrawText's flags: the vertical alignment holds for a single line only, else the text
+        ' starts at the top.
+        If (nFormat And enuTextFormat.enuTextFormatSingleLine) <> 0 Then
+            If (nFormat And enuTextFormat.enuTextFormatVCenter) <> 0 Then oFormat.LineAlignment = StringAlignment.Center
+            If (nFormat And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far
+        End If
         If fWidth > 0 AndAlso fHeight > 0 Then
             Dim tRect As New RectangleF(x, y, fWidth, fHeight)
             AddShape(Sub(g) g.DrawString(sText, oTextFont, oBrush, tRect, oFormat))

@@ -95,4 +95,19 @@ Public Class ChartMouseTests
         End Sub
     End Class
 
+    ''' <summary>The chart's date scale and price scale show their labels (dark text in their areas).</summary>
+    <Fact>
+    Public Sub ThePriceAndDateScalesShowLabels()
+        Dim oWindow As Object = OpenChart("ACME")
+        Dim oChart As CyraLia.CChart = Chart(oWindow)
+        oWindow.GetType().GetMethod("Render", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, Nothing)
+        Dim oBitmap As Drawing.Bitmap = CType(Member(Member(oWindow, "moSurface"), "moBitmap"), Drawing.Bitmap)
+        For Each nArea As CyraLia.CChart.enuChartArea In {CyraLia.CChart.enuChartArea.enuChartAreaDates, CyraLia.CChart.enuChartArea.enuChartAreaPriceScale}
+            Dim nDark As Integer = (From x In Enumerable.Range(0, oBitmap.Width) From y In Enumerable.Range(0, oBitmap.Height)
+                                    Where oChart.WithinArea(nArea, x, y, False) AndAlso oBitmap.GetPixel(x, y).GetBrightness() < 0.3).Count()
+            Assert.True(nDark > 20, nArea.ToString())
+        Next
+        CloseChart(oWindow)
+    End Sub
+
 End Class
