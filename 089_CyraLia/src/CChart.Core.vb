@@ -568,28 +568,22 @@ Partial Public Class CChart
     End Sub
 
     ''' <summary>
-    ''' The drawings of the chart as one blob: their count, then per drawing its type, its scale
-    ''' and its settings. Only drawings the user placed are kept; with none the blob is Nothing.
+    ''' The drawings of the chart as one blob (CPersistenceGO's): per drawing its settings, under
+    ''' the chart area it lies in. Only drawings the user placed are kept; with none the blob is
+    ''' Nothing.
     ''' </summary>
     Private Function GetGOsBBlob(ByVal bSelectedOnly As Boolean) As Byte()
-        Dim oStream As New System.IO.MemoryStream
-        Dim oWriter As New System.IO.BinaryWriter(oStream)
-        Dim colGraphs As New List(Of IOTGraph)
+        Dim oBlob As New CPersistenceGO
+        Dim bAny As Boolean
         For Each oGraph As IOTGraph In mcolGraphs
-            If IsPersistentGraph(oGraph.Type) AndAlso (Not bSelectedOnly OrElse oGraph.Selected) AndAlso Not oGraph.IsEmpty Then colGraphs.Add(oGraph)
+            If IsPersistentGraph(oGraph.Type) AndAlso (Not bSelectedOnly OrElse oGraph.Selected) AndAlso Not oGraph.IsEmpty Then
+                Dim abySettings() As Byte = CType(oGraph.GetSettings(), Byte())
+                If abySettings Is Nothing Then Continue For
+                oBlob.AddSBlob2BBlob(abySettings, abySettings.Length, CStr(oGraph.GraphScale))
+                bAny = True
+            End If
         Next
-        If colGraphs.Count = 0 Then Return Nothing
-        oWriter.Write(colGraphs.Count)
-        For Each oGraph As IOTGraph In colGraphs
-            Dim abySettings() As Byte = CType(oGraph.GetSettings(), Byte())
-            If abySettings Is Nothing Then abySettings = New Byte() {}
-            oWriter.Write(CInt(oGraph.Type))
-            oWriter.Write(oGraph.GraphScale)
-            oWriter.Write(abySettings.Length)
-            oWriter.Write(abySettings)
-        Next
-        oWriter.Flush()
-        Return oStream.ToArray()
+        Return If(bAny, oBlob.BBlob, Nothing)
     End Function
 
     ''' <summary>Rebuilds the drawings of the chart from the symbol's stored drawings.</summary>
@@ -603,50 +597,101 @@ Partial Public Class CChart
         mcolGraphs = colGraphs
         abyData = goGraphicalObjects.LoadGO(mtSymbolInfo.sSymbol, mtSymbolInfo.sCountry, mtSymbolInfo.sExchange, mtSymbolInfo.nSymbolType)
         If Not abyData Is Nothing AndAlso abyData.Length > 0 Then
-            Dim oReader As New System.IO.BinaryReader(New System.IO.MemoryStream(abyData))
-            Dim nCount As Integer = oReader.ReadInt32()
-            For nIndex As Integer = 1 To nCount
-                Dim nType As enuGraphType = CType(oReader.ReadInt32(), enuGraphType)
-                Dim nScale As Integer = oReader.ReadInt32()
-                Dim abySettings() As Byte = oReader.ReadBytes(oReader.ReadInt32())
+            Dim oBlob As New CPersistenceGO
+            Dim nType As enuGraphType, sArea As String = String.Empty, abySettings() As Byte = Nothing
+            oBlob.BBlob = abyData
+            oBlob.EnumBegin("")
+            While oBlob.EnumNextSBlob(nType, sArea, abySettings)
                 Dim oGraph As IOTGraph = CreateGraph(nType)
                 If Not oGraph Is Nothing Then
                     oGraph.Initialize(Me, Me, moDP)
-                    oGraph.GraphScale = nScale
+                    oGraph.GraphScale = CInt(Val(sArea))
                     oGraph.SetSettings(abySettings)
                     mcolGraphs.Add(oGraph)
                 End If
-            Next
+            End While
         End If
         mbGraphsLoaded = True
         mbDirtyGraphs = True
     End Sub
 
-    ''' <summary>A new drawing of a type, from the drawing library (Nothing for a type it lacks).</summary>
+    ''' <summary>
+    ''' A new drawing of a type, from the drawing library (Nothing for a type it lacks); the
+    ''' drawings that draw several types are told theirs.
+    ''' </summary>
     Private Shared Function CreateGraph(ByVal nType As enuGraphType) As IOTGraph
+        Dim oGraph As IOTGraph = Nothing
         Select Case nType
             Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport
-                Return New CDrawTrendline
-            Case enuGraphType.enuGraphTypeEights : Return New CDrawEights
-            Case enuGraphType.enuGraphTypeAlert : Return New CDrawAlert
-            Case enuGraphType.enuGraphTypeFibonacciRetracement, enuGraphType.enuGraphTypeFibonacciExt : Return New CDrawFibonacciExt
-            Case enuGraphType.enuGraphTypeRewardRisk : Return New CDrawRewardRisk
-            Case enuGraphType.enuGraphTypePitchfork : Return New CDrawPitchfork
-            Case enuGraphType.enuGraphTypeRegressionChannel : Return New CDrawRegressionChannel
-            Case enuGraphType.enuGraphTypeFibonacciArc : Return New CDrawFibonacciArc
-            Case enuGraphType.enuGraphTypeGannFan : Return New CDrawGannFan
-            Case enuGraphType.enuGraphTypeTironeLevels : Return New CDrawTironeLevels
-            Case enuGraphType.enuGraphTypeCycleLines : Return New CDrawCycleLines
-            Case enuGraphType.enuGraphTypeRectangle : Return New CDrawRectangle
-            Case enuGraphType.enuGraphTypeEllipse : Return New CDrawEllipse
-            Case enuGraphType.enuGraphTypeParallelLines : Return New CDrawParallelLines
-            Case enuGraphType.enuGraphTypeArrow : Return New CDrawArrow
-            Case enuGraphType.enuGraphTypeTarget : Return New CDrawTarget
-            Case enuGraphType.enuGraphTypeOutsideRange : Return New CDrawOutsideRange
-            Case enuGraphType.enuGraphTypeSineWave : Return New CDrawSineWave
+                oGraph = New CDrawTrendline
+                oGraph.SetProperties(CShort(enuGraphProp.enuGraphType), nType)
+            Case enuGraphType.enuGraphTypeEights, enuGraphType.enuGraphTypeFibonacciRetracement
+                oGraph = New CDrawEights
+                oGraph.SetProperties(CDrawEights.enuEightsProp.enuEightsPropSubtype, nType)
+            Case enuGraphType.enuGraphTypeAlert : oGraph = New CDrawAlert
+            Case enuGraphType.enuGraphTypeFibonacciExt : oGraph = New CDrawFibonacciExt
+            Case enuGraphType.enuGraphTypeRewardRisk : oGraph = New CDrawRewardRisk
+            Case enuGraphType.enuGraphTypePitchfork : oGraph = New CDrawPitchfork
+            Case enuGraphType.enuGraphTypeRegressionChannel : oGraph = New CDrawRegressionChannel
+            Case enuGraphType.enuGraphTypeFibonacciArc : oGraph = New CDrawFibonacciArc
+            Case enuGraphType.enuGraphTypeGannFan : oGraph = New CDrawGannFan
+            Case enuGraphType.enuGraphTypeTironeLevels : oGraph = New CDrawTironeLevels
+            Case enuGraphType.enuGraphTypeCycleLines : oGraph = New CDrawCycleLines
+            Case enuGraphType.enuGraphTypeRectangle : oGraph = New CDrawRectangle
+            Case enuGraphType.enuGraphTypeEllipse : oGraph = New CDrawEllipse
+            Case enuGraphType.enuGraphTypeParallelLines : oGraph = New CDrawParallelLines
+            Case enuGraphType.enuGraphTypeArrow : oGraph = New CDrawArrow
+            Case enuGraphType.enuGraphTypeTarget : oGraph = New CDrawTarget
+            Case enuGraphType.enuGraphTypeOutsideRange : oGraph = New CDrawOutsideRange
+            Case enuGraphType.enuGraphTypeSineWave : oGraph = New CDrawSineWave
+            Case enuGraphType.enuGraphTypeVLine : oGraph = New CDrawVLine
+            Case enuGraphType.enuGraphTypeText : oGraph = New CDrawText
         End Select
-        Return Nothing
+        Return oGraph
     End Function
+
+    ''' <summary>The drawing a drawing tool places (Other for a tool that places none).</summary>
+    Private Shared Function GraphTypeOfMode(ByVal nMode As enuPCDGraphMode) As enuGraphType
+        Select Case nMode
+            Case enuPCDGraphMode.enuGraphModeLine, enuPCDGraphMode.enuGraphModeAlert : Return enuGraphType.enuGraphTypeLine
+            Case enuPCDGraphMode.enuGraphModeSupport, enuPCDGraphMode.enuGraphModeSupResAlert : Return enuGraphType.enuGraphTypeSupport
+            Case enuPCDGraphMode.enuGraphModeSegment : Return enuGraphType.enuGraphTypeSegment
+            Case enuPCDGraphMode.enuGraphModeRay : Return enuGraphType.enuGraphTypeRay
+            Case enuPCDGraphMode.enuGraphModeEights, enuPCDGraphMode.enuGraphModeEightsAlert : Return enuGraphType.enuGraphTypeEights
+            Case enuPCDGraphMode.enuGraphModeFibonacciRetracement : Return enuGraphType.enuGraphTypeFibonacciRetracement
+            Case enuPCDGraphMode.enuGraphModeFibonacciExt : Return enuGraphType.enuGraphTypeFibonacciExt
+            Case enuPCDGraphMode.enuGraphModeRewardRisk : Return enuGraphType.enuGraphTypeRewardRisk
+            Case enuPCDGraphMode.enuGraphModePitchfork : Return enuGraphType.enuGraphTypePitchfork
+            Case enuPCDGraphMode.enuGraphModeRegressionChannel : Return enuGraphType.enuGraphTypeRegressionChannel
+            Case enuPCDGraphMode.enuGraphModeFibonacciArc : Return enuGraphType.enuGraphTypeFibonacciArc
+            Case enuPCDGraphMode.enuGraphModeGannFan : Return enuGraphType.enuGraphTypeGannFan
+            Case enuPCDGraphMode.enuGraphModeTironeLevels : Return enuGraphType.enuGraphTypeTironeLevels
+            Case enuPCDGraphMode.enuGraphModeCycleLines : Return enuGraphType.enuGraphTypeCycleLines
+            Case enuPCDGraphMode.enuGraphModeRectangle : Return enuGraphType.enuGraphTypeRectangle
+            Case enuPCDGraphMode.enuGraphModeEllipse : Return enuGraphType.enuGraphTypeEllipse
+            Case enuPCDGraphMode.enuGraphModeParallelLines : Return enuGraphType.enuGraphTypeParallelLines
+            Case enuPCDGraphMode.enuGraphModeArrow : Return enuGraphType.enuGraphTypeArrow
+            Case enuPCDGraphMode.enuGraphModeTarget : Return enuGraphType.enuGraphTypeTarget
+            Case enuPCDGraphMode.enuGraphModeOutRange : Return enuGraphType.enuGraphTypeOutsideRange
+            Case enuPCDGraphMode.enuGraphModeSineWave : Return enuGraphType.enuGraphTypeSineWave
+            Case enuPCDGraphMode.enuGraphModeVLine : Return enuGraphType.enuGraphTypeVLine
+            Case enuPCDGraphMode.enuGraphModeText : Return enuGraphType.enuGraphTypeText
+        End Select
+        Return enuGraphType.enuGraphTypeOther
+    End Function
+
+    ''' <summary>
+    ''' With a drawing tool chosen, a press on the chart starts a new drawing of the tool (unless
+    ''' one is being placed): it becomes the active graph that the press places.
+    ''' </summary>
+    Private Sub StartNewGraph()
+        If Not moActiveGraph Is Nothing AndAlso Not mcolGraphs.Contains(moActiveGraph) Then Exit Sub
+        Dim oGraph As IOTGraph = CreateGraph(GraphTypeOfMode(mnGraphMode))
+        If oGraph Is Nothing Then Exit Sub
+        GraphDeActivate()
+        oGraph.Initialize(Me, Me, moDP)
+        GraphActivate(oGraph)
+    End Sub
 #End Region
 
 #Region "IOTGraph: the chart on its picture"
@@ -668,15 +713,16 @@ Partial Public Class CChart
         Dim sNativeInfo As String = String.Empty
         Try
             TerminatePlots()
-            For Each oGraph As IOTGraph In mcolGraphs
-                oGraph.Terminate()
-            Next
-            mcolGraphs = New List(Of IOTGraph)
+            ' The symbol's store keeps the drawings as the chart leaves them.
             If Not moRTData Is Nothing Then
                 If Not goGraphicalObjects Is Nothing Then goGraphicalObjects.Unsubscribe(mtSymbolInfo.sSymbol, mtSymbolInfo.sCountry, mtSymbolInfo.sExchange, mtSymbolInfo.nSymbolType, Me)
                 moRTData.FreeReference(Me, Nothing)
                 moRTData = Nothing
             End If
+            For Each oGraph As IOTGraph In mcolGraphs
+                oGraph.Terminate()
+            Next
+            mcolGraphs = New List(Of IOTGraph)
             If Not moPicture Is Nothing Then DestroyBuffers()
             moPicture = Nothing
             moGraphManager = Nothing
@@ -722,6 +768,7 @@ Partial Public Class CChart
             Return True
         End If
         If HandleDeleteGraph(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
+        If nButton = enuMouseButtons.enuLeftButton Then StartNewGraph()
         If HandleNewGraph(nArea, nButton, nShift, fX, fY, tgScale) Then Return True
         ' A right click selects the drawing or plot under it, then shows the chart's menu for it.
         Dim bSelected As Boolean = HandleSelectGraph(nArea, nButton, nShift, fX, fY, tgScale) OrElse HandleSelectPlot(nArea, nButton, nShift, fX, fY, tgScale)
@@ -765,6 +812,10 @@ Partial Public Class CChart
             bHandled = moActiveGraph.MouseUp(nButton, nShift, fX, fY, tgScale.fOriginX, tgScale.fOriginY, tgScale.fWidth, tgScale.fHeight)
             If mbAddNewGraphStart AndAlso Not mcolGraphs.Contains(moActiveGraph) AndAlso Not moActiveGraph.IsEmpty Then
                 mcolGraphs.Add(moActiveGraph)
+                ' The alert tools' drawing becomes an alert line of the program's alerts.
+                Select Case mnGraphMode
+                    Case enuPCDGraphMode.enuGraphModeAlert, enuPCDGraphMode.enuGraphModeSupResAlert, enuPCDGraphMode.enuGraphModeEightsAlert : SetGraphAlert()
+                End Select
                 If Not goGraphicalObjects Is Nothing Then goGraphicalObjects.AddGraph(mtSymbolInfo.sSymbol, mtSymbolInfo.sCountry, mtSymbolInfo.sExchange, mtSymbolInfo.nSymbolType, moActiveGraph, Me)
             ElseIf bHandled Then
                 GraphChanged(moActiveGraph)

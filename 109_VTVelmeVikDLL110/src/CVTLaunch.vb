@@ -219,6 +219,10 @@ Partial Public Class CVTLaunch
         goProfileIni = New CIni(goProfile.ProfileDatabase, "Ini")
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(goProfile.ProfileDatabase)
         CWorld.CreateTables(goGlobals.gdbProfile)
+        ' The chart drawings of the profile's symbols.
+        If Not VTProcess110.modMain.goGraphicalObjects Is Nothing Then VTProcess110.modMain.goGraphicalObjects.Terminate()
+        VTProcess110.modMain.goGraphicalObjects = New CGraphicalObjects
+        VTProcess110.modMain.goGraphicalObjects.Initialize(goGlobals.gdbProfile)
         ' The profile's pattern settings (its Ini and CustomPatterns tables).
         moPatternManager.LoadSettings(goProfile.ProfileDatabase)
         goWorld = New CWorld(goProfile, Me)

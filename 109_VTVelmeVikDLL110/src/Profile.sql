@@ -20,6 +20,11 @@ CREATE TABLE [PeriodSettings] ([Periodicity] SMALLINT, [Compression] SMALLINT, [
     [AdvisorThresholdPct] REAL, [votingTolerance] REAL, [enableGoodSys] SMALLINT, [maxGoodSys] SMALLINT, [MinSigForGoodSys] SMALLINT,
     [Use] SMALLINT, [Bars] INT, [LastBars] INT, [Description] TEXT(255) COLLATE NOCASE, [Parameters] LONGTEXT);
 
+-- GraphicalObjects: the chart drawings of each symbol (004 CGraphicalObjects, a blob a symbol in
+-- CPersistenceGO's format). Empty.
+CREATE TABLE [GraphicalObjects] ([Symbol] TEXT(50) NOT NULL, [Country] TEXT(10) NOT NULL, [Exchange] TEXT(50) NOT NULL, [SymbolType] SMALLINT NOT NULL,
+    [GO] LONGBLOB, CONSTRAINT [PrimaryKey] PRIMARY KEY ([Symbol], [Country], [Exchange], [SymbolType]));
+
 -- Columns: the focus list's columns (Class I an indicator column, S a signal one; its place in the
 -- list of each profile type, FL and FLEasy), which the analysis computes per symbol. Empty: none.
 CREATE TABLE [Columns] ([Class] TEXT(1), [ProfileMode] TEXT(1), [Period] TEXT(1), [Field] TEXT(64) COLLATE NOCASE, [ColName] TEXT(64),
