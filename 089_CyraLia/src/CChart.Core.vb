@@ -68,6 +68,7 @@ Partial Public Class CChart
     Private mbShowGrid As Boolean
     Private mbShowReinforcedSignals As Boolean
     Private mbShowVolumeData As Boolean
+    Private mbShowPatterns As Boolean
     Private mbSignalsVisible As Boolean
     Private mbSizingPanes As Boolean
     Private mbTemplateDropdownVisible As Boolean
@@ -399,6 +400,8 @@ Partial Public Class CChart
             End If
             mbGraphsLoaded = False
             If Not moPicture Is Nothing Then ReLoadGraphs()
+            ' The template's plots (and stops and patterns) on the new data.
+            If Not moDP Is Nothing Then ApplyTemplate(False, True, CChartTemplate.enuTemplateUpdate.enuAllPlots)
             mbDirtyScale = True
             SetDirty("Initialize")
             RaiseEvent UpdateTitle(GetTitle())
@@ -491,6 +494,9 @@ Partial Public Class CChart
             End If
             If bReplot AndAlso (nUpdate And CChartTemplate.enuTemplateUpdate.enuAllPlots) <> 0 Then
                 LoadTemplatePlots()
+                ' The template's stops, and the patterns when they are shown, plot with the rest.
+                If moTemplate.ShowStops Then DrawStops(False, True)
+                If mbShowPatterns Then DrawPatterns(False, True)
             End If
             mbDirtyScale = True
             SetDirty("ApplyTemplate")
@@ -498,6 +504,22 @@ Partial Public Class CChart
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The chart's patterns (View > Patterns Feature): the pattern engine finds them on the chart's
+    ''' bars and draws them, or they are taken away.
+    ''' </summary>
+    Public Sub ShowPatterns(ByVal bShow As Boolean)
+        mbShowPatterns = bShow
+        Dim oPlot As IOTSystemPlotEx = FindExistingPlot(enuPlotType.enuPlotTypePatterns)
+        If bShow Then
+            DrawPatterns(False, True)
+        ElseIf Not oPlot Is Nothing Then
+            oPlot.Terminate(False)
+            mcolPlots.Remove(oPlot)
+        End If
+        SetDirty("ShowPatterns")
     End Sub
 
     ''' <summary>Plots the template's plottables again, each in the pane the template gives it.</summary>

@@ -96,7 +96,8 @@ Partial Public Class CChartTemplate
     Private mbShowEntryDelays As Boolean
     Private mbShowExitDelays As Boolean
     Private mbShowExitCodes As Boolean
-    Private mbPatternPowerToolbar As Boolean
+    ''' <summary>The chart's patterns take the strength set on the toolbar (the pattern power passed as -1, "toolbar defined"); off, none are plotted.</summary>
+    Private mbPatternPowerToolbar As Boolean = True
     Private mfOpaqueness As Single = 1
     Private mnTargetMode As enuTargetMode = enuTargetMode.enuNone
     Private manRTFields(NUM_RT_FIELDS - 1) As Integer

@@ -18,6 +18,7 @@ Friend Class CChartWindow
     Private moSurface As CGDIPlus
     Private ReadOnly moChart As New CChart
     Private moRTData As CRTData
+    Private moAnalysis As CAnalyze
     Private mtSymbol As tSymbol
     Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
     Private mnCompression As Short = 1
@@ -81,7 +82,12 @@ Friend Class CChartWindow
             moRTData = modMain.goDataServer.GetReferenceVTEx(.sSymbol, If(Len(.sDisplaySymbol) > 0, .sDisplaySymbol, .sSymbol), .sName, .sCountry, .sExchange, .sGroup, .nSymbolType, sDataSource, sDataPath, True, True, moChart, Nothing)
         End With
         If Not moRTData Is Nothing Then moRTData.RequestAllMissingData(False, 0, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
-        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), Nothing, tSymbol, tSymbol, nPeriodicity, nCompression)
+        ' The symbol's analysis (its signals, stops and patterns on the chart).
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, moChart)
+        With tSymbol
+            moAnalysis = If(modMain.goAnalyzeServer Is Nothing, Nothing, modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, moChart))
+        End With
+        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalysis, tSymbol, tSymbol, nPeriodicity, nCompression)
         If Not oOld Is Nothing AndAlso Not oOld Is moRTData Then modMain.goDataServer.FreeReference(oOld, moChart)
         Window.Refresh()
         Render()
@@ -92,7 +98,7 @@ Friend Class CChartWindow
         If moRTData Is Nothing Then Exit Sub
         Dim oDP As IOTDP = moRTData.DPObject(mnPeriodicity, mnCompression)
         If oDP Is Nothing Then Exit Sub
-        moChart.Initialize(moRTData, oDP, Nothing, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
+        moChart.Initialize(moRTData, oDP, moAnalysis, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
         Render()
     End Sub
 
@@ -167,6 +173,8 @@ Friend Class CChartWindow
     Friend Sub Close()
         If Not moRTData Is Nothing Then modMain.goDataServer.FreeReference(moRTData, moChart)
         moRTData = Nothing
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, moChart)
+        moAnalysis = Nothing
         If Not moSurface Is Nothing Then moSurface.Terminate()
         moSurface = Nothing
     End Sub

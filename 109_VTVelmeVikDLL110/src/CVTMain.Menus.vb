@@ -1368,6 +1368,13 @@ Partial Public Class CVTMain
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
         moUI.mnuViewPatternsFeatureChecked = Not moUI.mnuViewPatternsFeatureChecked
+        ' The analysis finds the charts' patterns (the pattern engine), which the charts draw.
+        modMain.goAnalyzeServer.AnalyzePatterns = moUI.mnuViewPatternsFeatureChecked
+        For Each oWindow As CChartWindow In mcolWindows.Values
+            If moUI.mnuViewPatternsFeatureChecked Then QueueSymbol(oWindow.Symbol, oWindow.Periodicity, oWindow.Compression, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunPatterns)
+            oWindow.Chart.ShowPatterns(moUI.mnuViewPatternsFeatureChecked)
+            oWindow.Render()
+        Next
         goWorld.UpdatePlots()
     End Sub
 

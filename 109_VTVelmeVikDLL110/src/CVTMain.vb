@@ -207,6 +207,7 @@ Partial Public Class CVTMain
         oWindow.Attach(oWindowInfo.Handle)
         moActive = oWindow
         ShowSymbol(oWindow, tSymbol, nPeriodicity, nCompression)
+        If moUI.mnuViewPatternsFeatureChecked Then oWindow.Chart.ShowPatterns(True)
         Return oWindow
     End Function
 

@@ -36,4 +36,18 @@ Public Class ChartDrawingTests
         ChartMouseTests.CloseChart(oWindow)
     End Sub
 
+    ''' <summary>View > Patterns Feature puts the pattern engine's plot on the charts, and takes it away again.</summary>
+    <Fact>
+    Public Sub ThePatternsFeaturePlotsThePatternsOnTheCharts()
+        Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
+        Dim fnPatterns As Func(Of Integer) = Function() CType(ChartMouseTests.Member(ChartMouseTests.Chart(oWindow), "mcolPlots"), List(Of IOTSystemPlotEx)).Where(Function(p) p.PlotType = enuPlotType.enuPlotTypePatterns).Count()
+        Assert.Equal(0, fnPatterns())
+        Item("mnuViewPatternsFeature").PerformClick()
+        Assert.Equal(1, fnPatterns())
+        Assert.True(VTProcess110.modMain.goAnalyzeServer.AnalyzePatterns)
+        Item("mnuViewPatternsFeature").PerformClick()
+        Assert.Equal(0, fnPatterns())
+        ChartMouseTests.CloseChart(oWindow)
+    End Sub
+
 End Class

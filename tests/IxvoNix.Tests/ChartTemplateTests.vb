@@ -3,33 +3,31 @@ Imports System.IO
 ''' <summary>A chart's template: the manager's, kept in its file, and copied under a new name.</summary>
 Public Class ChartTemplateTests
 
-    ''' <summary>A chart shows the default template of the manager; what Chart Options changes in it is written to its file.</summary>
+    Private Shared Function Manager() As CyraLia.CChartTemplateMgr
+        Return CType(VelnoMex.modUtilityMain.goChartTemplateManager, CyraLia.CChartTemplateMgr)
+    End Function
+
+    ''' <summary>A chart shows the manager's default template, the one kept in its file.</summary>
     <Fact>
-    Public Sub AChartsTemplateIsTheDefaultTemplateKeptInItsFile()
+    Public Sub AChartsTemplateIsTheManagersDefaultTemplate()
         Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
-        Dim oTemplate As CyraLia.CChartTemplate = ChartMouseTests.Chart(oWindow).Template
-        Assert.Equal("Default", oTemplate.Name)
-        Dim nType As ZenveLor.enuChartType = oTemplate.ChartType
-        oTemplate.ChartType = If(nType = ZenveLor.enuChartType.enuChartTypeCandle, ZenveLor.enuChartType.enuChartTypeBar, ZenveLor.enuChartType.enuChartTypeCandle)
-        oTemplate.Save()
-        Dim oReread As New CyraLia.CChartTemplate(oTemplate.Path, "Default", "Ini", False)
-        Assert.Equal(oTemplate.ChartType, oReread.ChartType)
-        oTemplate.ChartType = nType
-        oTemplate.Save()
+        Assert.Same(Manager().GetTemplate("Default", False), ChartMouseTests.Chart(oWindow).Template)
         ChartMouseTests.CloseChart(oWindow)
     End Sub
 
-    ''' <summary>Save As makes a template file beside the template and lists it in the manager.</summary>
+    ''' <summary>Save As makes a template file beside the template and lists it; what is changed in it is written to its file.</summary>
     <Fact>
-    Public Sub SaveAsWritesTheCopyAndListsIt()
+    Public Sub SaveAsWritesTheCopyWhoseChangesAreKept()
         Program.Main()
-        Dim oMgr As CyraLia.CChartTemplateMgr = CType(VelnoMex.modUtilityMain.goChartTemplateManager, CyraLia.CChartTemplateMgr)
+        Dim oMgr As CyraLia.CChartTemplateMgr = Manager()
         Dim sBefore As String = LoggedErrors()
         oMgr.Duplicate(oMgr.GetTemplate("Default", False), "Copied")
         Assert.Equal(sBefore, LoggedErrors())
         Dim oCopy As CyraLia.CChartTemplate = oMgr.GetTemplate("Copied", False)
-        Assert.NotNull(oCopy)
         Assert.True(File.Exists(oCopy.Path))
+        oCopy.ChartType = ZenveLor.enuChartType.enuChartTypeCandle
+        oCopy.Save()
+        Assert.Equal(ZenveLor.enuChartType.enuChartTypeCandle, New CyraLia.CChartTemplate(oCopy.Path, "Copied", "Ini", False).ChartType)
         oMgr.Delete("Copied")
     End Sub
 
