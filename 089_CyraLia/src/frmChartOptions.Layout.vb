@@ -315,6 +315,11 @@ Partial Friend Class frmChartOptions
         Me.tabTradeScopes.Text = "TradeScopes"
         Me.tabTradeScopes.UseVisualStyleBackColor = True
         Me.tabsMain.Controls.Add(Me.tabTradeScopes)
+        ' The pages take the tab control's inner size now, so their controls anchor to it (Mono
+        ' sizes a page only at the tab control's layout, after the controls below are placed).
+        For Each oPage As TabPage In Me.tabsMain.TabPages
+            oPage.Size = New System.Drawing.Size(504, 374)
+        Next
         '
         'cmdCopyToCustom
         '
