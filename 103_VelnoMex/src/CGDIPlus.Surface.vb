@@ -37,6 +37,10 @@ Partial Public Class CGDIPlus
         Friend sDescription As String
         Friend bEnabled As Boolean = True
         Friend ReadOnly colShapes As New List(Of Action(Of Graphics))
+        ''' <summary>The scale the buffer was last enabled with, and the scale its shapes were drawn in.</summary>
+        Friend nScale As Integer
+        Friend bDrawnScaled As Boolean
+        Friend tDrawnScale As TScaleDef
     End Class
 
     Private WithEvents moSurface As Control
@@ -315,6 +319,7 @@ Partial Public Class CGDIPlus
         mcolBuffers(lHandle).bEnabled = bEnable
         If bEnable Then
             moCurrentBuffer = mcolBuffers(lHandle)
+            moCurrentBuffer.nScale = lScale
             mnCurrentScale = lScale
         ElseIf moCurrentBuffer Is mcolBuffers(lHandle) Then
             moCurrentBuffer = Nothing
@@ -331,7 +336,17 @@ Partial Public Class CGDIPlus
         If moBitmapGraphics Is Nothing OrElse Not mcolBuffers.ContainsKey(lHandle) Then Exit Sub
         Dim oBuffer As CBuffer = mcolBuffers(lHandle)
         If Not oBuffer.bEnabled Then Exit Sub
-        For Each oShape As Action(Of Graphics) In oBuffer.colShapes
+        Dim oRescale As Matrix = RescaleOf(oBuffer)
+        For Each oBufferShape As Action(Of Graphics) In oBuffer.colShapes
+            Dim oShape As Action(Of Graphics) = oBufferShape
+            If Not oRescale Is Nothing Then
+                oShape = Sub(g)
+                             Dim oSaved As Matrix = g.Transform
+                             g.MultiplyTransform(oRescale)
+                             oBufferShape(g)
+                             g.Transform = oSaved
+                         End Sub
+            End If
             If mbRendering Then
                 mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(oBuffer.nZOrder, oShape))
             Else
@@ -339,6 +354,25 @@ Partial Public Class CGDIPlus
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' A buffer keeps its shapes in the pixels of the scale they were drawn in. When the graph has
+    ''' since enabled it with another scale (the chart resized, zoomed or scrolled without drawing
+    ''' its bars again), the shapes are carried from the old scale's pixels to the new one's, as the
+    ''' picture maps a buffer's user coordinates through its current scale. Nothing when the scale
+    ''' is the same (or logarithmic).
+    ''' </summary>
+    Private Function RescaleOf(ByVal oBuffer As CBuffer) As Matrix
+        If Not oBuffer.bDrawnScaled OrElse Not mcolScales.ContainsKey(oBuffer.nScale) Then Return Nothing
+        Dim tOld As TScaleDef = oBuffer.tDrawnScale, tNew As TScaleDef = mcolScales(oBuffer.nScale)
+        If tOld.tDev = tNew.tDev AndAlso tOld.tUser = tNew.tUser Then Return Nothing
+        If tOld.bLog OrElse tNew.bLog OrElse tOld.tDev.Width = 0 OrElse tOld.tDev.Height = 0 OrElse tNew.tUser.Width = 0 OrElse tNew.tUser.Height = 0 Then Return Nothing
+        Dim fScaleX As Single = tOld.tUser.Width / tOld.tDev.Width * tNew.tDev.Width / tNew.tUser.Width
+        Dim fScaleY As Single = tOld.tUser.Height / tOld.tDev.Height * tNew.tDev.Height / tNew.tUser.Height
+        Dim fOffsetX As Single = tNew.tDev.X + (tOld.tUser.X - tOld.tDev.X * tOld.tUser.Width / tOld.tDev.Width - tNew.tUser.X) * tNew.tDev.Width / tNew.tUser.Width
+        Dim fOffsetY As Single = tNew.tDev.Bottom - (tOld.tUser.Y - tNew.tUser.Y + tOld.tDev.Bottom * tOld.tUser.Height / tOld.tDev.Height) * tNew.tDev.Height / tNew.tUser.Height
+        Return New Matrix(fScaleX, 0, 0, fScaleY, fOffsetX, fOffsetY)
+    End Function
 
     ''' <summary>Paints what the graph drew during Render, back to front (in drawing order within a layer).</summary>
     Private Sub PaintFrame()
@@ -563,6 +597,10 @@ Partial Public Class CGDIPlus
     ''' <summary>A shape goes into the current buffer, or straight onto the bitmap when there is none.</summary>
     Private Sub AddShape(ByVal oShape As Action(Of Graphics))
         If Not moCurrentBuffer Is Nothing AndAlso mbBufferDrawing Then
+            If moCurrentBuffer.colShapes.Count = 0 Then
+                moCurrentBuffer.bDrawnScaled = mcolScales.ContainsKey(mnCurrentScale)
+                If moCurrentBuffer.bDrawnScaled Then moCurrentBuffer.tDrawnScale = mcolScales(mnCurrentScale)
+            End If
             moCurrentBuffer.colShapes.Add(oShape)
         ElseIf mbRendering Then
             mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(enuZOrder.enuZOrderFront, oShape))

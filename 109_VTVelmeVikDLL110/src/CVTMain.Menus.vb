@@ -256,7 +256,10 @@ Partial Public Class CVTMain
     Private Sub TileCharts(ByVal bHorizontal As Boolean)
         Dim colWindows As List(Of CChartWindow) = mcolWindows.Values.ToList()
         If colWindows.Count = 0 Then Exit Sub
+        ' The main window's area under its menu and toolbars (its content), on the screen.
         Dim oArea As Drawing.Rectangle = Screen.PrimaryScreen.WorkingArea
+        Dim oContent As ToolStripContainer = TryCast(CType(moUI, Control).Controls.Find("ToolStripContainer", True).FirstOrDefault(), ToolStripContainer)
+        If Not oContent Is Nothing Then oArea = oContent.ContentPanel.RectangleToScreen(oContent.ContentPanel.ClientRectangle)
         Dim nCount As Integer = colWindows.Count
         For nIndex As Integer = 0 To nCount - 1
             If bHorizontal Then
@@ -264,6 +267,8 @@ Partial Public Class CVTMain
             Else
                 colWindows(nIndex).Window.MoveIt(oArea.Left + nIndex * oArea.Width \ nCount, oArea.Top, oArea.Width \ nCount, oArea.Height)
             End If
+            ' Drawn at once at the new size.
+            colWindows(nIndex).Resize()
         Next
     End Sub
 

@@ -110,4 +110,19 @@ Public Class ChartMouseTests
         CloseChart(oWindow)
     End Sub
 
+    ''' <summary>Window > Tile Horizontal lays the charts out under the main window's menus and toolbars, drawn at their new size.</summary>
+    <Fact>
+    Public Sub TilingKeepsTheMenusFreeAndRedrawsTheCharts()
+        Dim oWindow As Object = OpenChart("ACME")
+        Item("mnuWindowTileHorizontal").PerformClick()
+        WaitFor(Function() False, 1)
+        Dim oContent As ToolStripContainer = CType(Ctl(Program.Main(), "ToolStripContainer"), ToolStripContainer)
+        Dim tArea As Drawing.Rectangle = oContent.ContentPanel.RectangleToScreen(oContent.ContentPanel.ClientRectangle)
+        Dim oForm As Form = Form(oWindow)
+        Assert.True(oForm.Top >= tArea.Top, oForm.Bounds.ToString() & " over " & tArea.ToString())
+        Dim oBitmap As Drawing.Bitmap = CType(Member(Member(oWindow, "moSurface"), "moBitmap"), Drawing.Bitmap)
+        Assert.Equal(oForm.ClientSize, oBitmap.Size)
+        CloseChart(oWindow)
+    End Sub
+
 End Class
