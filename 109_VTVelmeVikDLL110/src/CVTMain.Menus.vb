@@ -1074,6 +1074,31 @@ Partial Public Class CVTMain
         CType(moLaunch, IOTProcessCallback).ChartBookReload(True, String.Empty)
     End Sub
 
+    ''' <summary>
+    ''' The playback's step (the animation timer while playing): the charts move on one bar, up to
+    ''' the playback's date (the right edge of each chart, or its history bar as Tools > Options'
+    ''' Playback says); from the start it begins a chart's width before the last bar, and at the
+    ''' last bar it stops.
+    ''' </summary>
+    Private Sub StepPlayback()
+        Dim oCallback As IOTProcessCallback = moLaunch
+        Dim oChart As IGalmeLia = If(moActive Is Nothing, Nothing, CType(moActive.Chart, IGalmeLia))
+        If oChart Is Nothing OrElse oChart.DP Is Nothing OrElse oChart.DP.NumRec = 0 Then Exit Sub
+        Dim oDP As IOTDP = oChart.DP
+        Dim nRec As Integer = If(oCallback.ChartDate = Date.MinValue, Math.Max(0, oDP.NumRec - 1 - oChart.NumRec), oDP.FindRecordByDate(oCallback.ChartDate) + 1)
+        If nRec < 0 OrElse nRec >= oDP.NumRec Then
+            mnuPopupPlaybackStopClick()
+            moUI.tmrAnimationEnabled = False
+            Exit Sub
+        End If
+        oCallback.ChartDate = oDP.Date(nRec)
+        Dim bHistoryBar As Boolean = goGlobals.goIni.LoadData("Options", "UseHistoryBar", False)
+        For Each oWindow As CChartWindow In mcolWindows.Values
+            If bHistoryBar Then oWindow.Chart.HistoryBarDate = oCallback.ChartDate Else oWindow.Chart.RightDate = oCallback.ChartDate
+            oWindow.Render()
+        Next
+    End Sub
+
     Public Sub mnuPopupPlaybackStartGameModeClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeClick
         ' A game against the market with the server: its profile opens in the game mode.
         goGlobals.ServerGameMode = True
@@ -1369,6 +1394,8 @@ Partial Public Class CVTMain
 
     Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
         moUI.mnuViewPlaybackFeatureChecked = Not moUI.mnuViewPlaybackFeatureChecked
+        ' The playback's commands (play, pause, stop, bookmarks), as its panel offers them.
+        If moUI.mnuViewPlaybackFeatureChecked Then CType(moUI, IVTMDIMainUIPopup).PopupPlaybackMenu() Else mnuPopupPlaybackStopClick()
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick

@@ -510,6 +510,7 @@ Partial Public Class CVTMain
     ''' <summary>The data server checks its requests for time-outs; the progress shown is brought up to date.</summary>
     Public Sub tmrAnimationTimer() Implements IVTMDIMain.tmrAnimationTimer
         If Not modMain.goDataServer Is Nothing Then modMain.goDataServer.CheckTimeouts()
+        If mbPlayback Then StepPlayback()
     End Sub
 
     ''' <summary>One queued symbol is processed: its data downloaded or reloaded, its analysis run.</summary>
