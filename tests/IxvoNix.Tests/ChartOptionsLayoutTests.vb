@@ -22,4 +22,29 @@ Public Class ChartOptionsLayoutTests
         Next
     End Sub
 
+    ''' <summary>An indicator switched on in the Indicators grid (as Test > Charting switches it) joins the template.</summary>
+    <Fact>
+    Public Sub AnIndicatorSwitchedOnInTheGridJoinsTheTemplate()
+        Dim bJoined As Boolean
+        ChooseWithDialog(Of Form)(Item("mnuEditChartOptions"),
+            Sub(oForm As Form)
+                Dim oGrid As Object = Ctl(oForm, "tdbIndicators")
+                Dim oTable As DataTable = CType(oGrid.DataSource, DataTable)
+                Dim nRow As Integer = Enumerable.Range(0, oTable.Rows.Count).First(Function(i) Not CBool(oTable.Rows(i)("Enabled")))
+                Dim sProgID As String = CStr(oTable.Rows(nRow)("ProgID"))
+                oGrid.Bookmark = nRow
+                oGrid.EditActive = True
+                oGrid.Columns.Item("Enabled").Value = True
+                oGrid.EditActive = False
+                Dim oTemplate As CyraLia.CChartTemplate = CType(ChartMouseTests.Member(oForm, "moTemplate"), CyraLia.CChartTemplate)
+                Dim oPlots As New CyraLia.CPlotTemplateCollectionCore
+                oTemplate.GetPlots(oPlots)
+                bJoined = Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = sProgID)
+                oGrid.EditActive = True
+                oGrid.Columns.Item("Enabled").Value = False
+                oGrid.EditActive = False
+            End Sub)
+        Assert.True(bJoined)
+    End Sub
+
 End Class
