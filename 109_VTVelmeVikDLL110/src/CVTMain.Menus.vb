@@ -13,6 +13,8 @@ Imports VTProcess110
 Partial Public Class CVTMain
 
     Private mbPlayback As Boolean
+    ''' <summary>The bar the playback has come to (MinValue before it starts).</summary>
+    Private mdPlaybackDate As Date = Date.MinValue
     Private mnTargetMode As enuTargetMode
     Private msRunningTest As String = String.Empty
     ''' <summary>The focus list's column whose header was clicked last (its popup's Remove and Width act on it).</summary>
@@ -1070,6 +1072,7 @@ Partial Public Class CVTMain
 
     Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
         mbPlayback = False
+        mdPlaybackDate = Date.MinValue
         CType(moLaunch, IOTProcessCallback).ChartDate = Date.MinValue
         CType(moLaunch, IOTProcessCallback).ChartBookReload(True, String.Empty)
     End Sub
@@ -1081,20 +1084,19 @@ Partial Public Class CVTMain
     ''' last bar it stops.
     ''' </summary>
     Private Sub StepPlayback()
-        Dim oCallback As IOTProcessCallback = moLaunch
         Dim oChart As IGalmeLia = If(moActive Is Nothing, Nothing, CType(moActive.Chart, IGalmeLia))
         If oChart Is Nothing OrElse oChart.DP Is Nothing OrElse oChart.DP.NumRec = 0 Then Exit Sub
         Dim oDP As IOTDP = oChart.DP
-        Dim nRec As Integer = If(oCallback.ChartDate = Date.MinValue, Math.Max(0, oDP.NumRec - 1 - oChart.NumRec), oDP.FindRecordByDate(oCallback.ChartDate) + 1)
+        Dim nRec As Integer = If(mdPlaybackDate = Date.MinValue, Math.Max(0, oDP.NumRec - 1 - oChart.NumRec), oDP.FindRecordByDate(mdPlaybackDate) + 1)
         If nRec < 0 OrElse nRec >= oDP.NumRec Then
             mnuPopupPlaybackStopClick()
             moUI.tmrAnimationEnabled = False
             Exit Sub
         End If
-        oCallback.ChartDate = oDP.Date(nRec)
+        mdPlaybackDate = oDP.Date(nRec)
         Dim bHistoryBar As Boolean = goGlobals.goIni.LoadData("Options", "UseHistoryBar", False)
         For Each oWindow As CChartWindow In mcolWindows.Values
-            If bHistoryBar Then oWindow.Chart.HistoryBarDate = oCallback.ChartDate Else oWindow.Chart.RightDate = oCallback.ChartDate
+            If bHistoryBar Then oWindow.Chart.HistoryBarDate = mdPlaybackDate Else oWindow.Chart.RightDate = mdPlaybackDate
             oWindow.Render()
         Next
     End Sub

@@ -42,10 +42,10 @@ Friend Module Program
             If Not File.Exists(sTo) Then File.Copy(sFile, sTo)
         Next
         Link(msDir, Path.Combine(msDir, "Dlls"))
-        For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists", "ChartTemplates"}
+        For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists"}
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then Link(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
-        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "OmniData", "Results", "VBA"}
+        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "OmniData", "Results", "VBA", "ChartTemplates"}
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
