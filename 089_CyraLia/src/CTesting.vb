@@ -111,6 +111,10 @@ Public Class CTesting
             ' The clone and save checks run on a default template before any form is opened.
             TestTemplateCloneSave(oTemplate, bErrorOnFailure, lNumTests, lNumFailed)
 
+            ' The template as it was, to restore at the end (the options form saves each change).
+            Dim oTemplateBefore As New CIni
+            goChartTemplateMgr.GetTemplate(sTemplate, False).SaveEx(oTemplateBefore)
+
             oFrm = New frmChartOptions
             oFrm.Init(goChartTemplateMgr, _
                       goChartTemplateMgr.GetTemplate(sTemplate, False), _
@@ -197,7 +201,8 @@ Public Class CTesting
             oFrm.Dispose()
 
             'Now restore the template
-            goChartTemplateMgr.GetTemplate(sTemplate, False).Reset()
+            goChartTemplateMgr.GetTemplate(sTemplate, False).Load(oTemplateBefore)
+            goChartTemplateMgr.GetTemplate(sTemplate, False).Save()
             goChartTemplateMgr.GetTemplate(sTemplate, False).Refresh()
 
             goProcess.ProcessMajor = ""

@@ -1336,9 +1336,9 @@ Partial Friend Class frmChartOptions
         End Try
     End Sub
 
-    ''' <summary>Writes the template to its file when it changed (not in the self-test, which resets the template from its file).</summary>
+    ''' <summary>Writes the template to its file when it changed.</summary>
     Private Sub SaveTemplate()
-        If moTemplate Is Nothing OrElse mnMode = enuMode.Test Then Exit Sub
+        If moTemplate Is Nothing Then Exit Sub
         ' A number still being typed counts.
         If TypeOf ActiveControl Is TextBox Then TargetsText_Leave(ActiveControl, EventArgs.Empty)
         If moTemplate.Dirty Then moTemplate.Save()
