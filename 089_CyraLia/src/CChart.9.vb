@@ -819,8 +819,8 @@ continue_for:
         Dim j As Integer
 
         For j = 0 To oColl.Count - 1
-            If (StrComp(sProgID, oColl(j).ProgID, CompareMethod.Text) = 0) Then
-                oUnique.Add(nUnique, oColl(j).SubProgId)
+            If (StrComp(sProgID, oColl.Item(j).ProgID, CompareMethod.Text) = 0) Then
+                oUnique.Add(nUnique, oColl.Item(j).SubProgId)
                 nUnique = nUnique + 1
             End If
         Next

@@ -64,6 +64,13 @@ Public Class ChartMouseTests
         oTemplate.GetPlots(oPlots)
         Assert.True(Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("MACD"))))
         Assert.True(oTemplate.Custom)
+        ' Its plots saved to the template again (as a pane border dragged saves them): the indicator stays, no error.
+        Dim sBefore As String = LoggedErrors()
+        Chart(oWindow).SavePlotsToTemplate()
+        Assert.Equal(sBefore, LoggedErrors())
+        oPlots = New CyraLia.CPlotTemplateCollectionCore
+        oTemplate.GetPlots(oPlots)
+        Assert.True(Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("MACD"))))
         CloseChart(oWindow)
     End Sub
 
