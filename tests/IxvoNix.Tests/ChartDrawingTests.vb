@@ -45,6 +45,11 @@ Public Class ChartDrawingTests
         Item("mnuViewPatternsFeature").PerformClick()
         Assert.Equal(1, fnPatterns())
         Assert.True(VTProcess110.modMain.goAnalyzeServer.AnalyzePatterns)
+        ' The analysis the feature asked for is run here (the symbol timer's work).
+        Dim colQueue As ICollection = CType(ChartMouseTests.Member(Converted(), "mcolSymbolCommands"), ICollection)
+        Do While colQueue.Count > 0
+            Converted().tmrProcessSymbolTimer()
+        Loop
         Item("mnuViewPatternsFeature").PerformClick()
         Assert.Equal(0, fnPatterns())
         ChartMouseTests.CloseChart(oWindow)

@@ -3,10 +3,34 @@ Imports System.Windows.Forms
 ''' <summary>Edit > Chart Options lays its plot tabs out as the designer means: the grid, and its buttons beside it.</summary>
 Public Class ChartOptionsLayoutTests
 
+    ''' <summary>Edit > Chart Options chosen; oSeen is given the options form (not another form a test left open).</summary>
+    Private Shared Sub ChartOptions(ByVal oSeen As Action(Of Form))
+        Dim bDone As Boolean
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If oForm.Visible AndAlso oForm.GetType().Name = "frmChartOptions" Then
+                                            oTimer.Stop()
+                                            Try
+                                                oSeen(oForm)
+                                            Finally
+                                                bDone = True
+                                                oForm.Close()
+                                            End Try
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+        Item("mnuEditChartOptions").PerformClick()
+        WaitFor(Function() bDone, 3)
+        oTimer.Dispose()
+    End Sub
+
     <Fact>
     Public Sub TheIndicatorsTabsButtonsStandBesideTheGrid()
         Dim tGrid As Drawing.Rectangle, atButtons() As Drawing.Rectangle = Nothing, tPage As Drawing.Rectangle
-        ChooseWithDialog(Of Form)(Item("mnuEditChartOptions"),
+        ChartOptions(
             Sub(oForm As Form)
                 Dim oPage As Control = Ctl(oForm, "tabIndicators")
                 CType(Ctl(oForm, "tabsMain"), TabControl).SelectedTab = CType(oPage, TabPage)
@@ -26,12 +50,13 @@ Public Class ChartOptionsLayoutTests
     <Fact>
     Public Sub AnIndicatorSwitchedOnInTheGridJoinsTheTemplate()
         Dim bJoined As Boolean
-        ChooseWithDialog(Of Form)(Item("mnuEditChartOptions"),
+        ChartOptions(
             Sub(oForm As Form)
                 Dim oGrid As Object = Ctl(oForm, "tdbIndicators")
                 Dim oTable As DataTable = CType(oGrid.DataSource, DataTable)
-                Dim nRow As Integer = Enumerable.Range(0, oTable.Rows.Count).First(Function(i) Not CBool(oTable.Rows(i)("Enabled")))
+                Dim nRow As Integer = Enumerable.Range(0, oTable.Rows.Count).First(Function(i) CStr(oTable.Rows(i)("Indicator")) = "Bollinger Bands")
                 Dim sProgID As String = CStr(oTable.Rows(nRow)("ProgID"))
+                Dim bWasOn As Boolean = CBool(oTable.Rows(nRow)("Enabled"))
                 oGrid.Bookmark = nRow
                 oGrid.EditActive = True
                 oGrid.Columns.Item("Enabled").Value = True
@@ -41,7 +66,7 @@ Public Class ChartOptionsLayoutTests
                 oTemplate.GetPlots(oPlots)
                 bJoined = Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = sProgID)
                 oGrid.EditActive = True
-                oGrid.Columns.Item("Enabled").Value = False
+                oGrid.Columns.Item("Enabled").Value = bWasOn
                 oGrid.EditActive = False
             End Sub)
         Assert.True(bJoined)
