@@ -702,7 +702,8 @@ continue_for:
                                     End If
                                 End If
                             End If
-                            oIndicator.Plot(oDP, oIndicatorLib, oSystemPlot, oVoteSignals)
+                            ' The analysis's signals are no vote line (indicators then get none).
+                            oIndicator.Plot(oDP, oIndicatorLib, oSystemPlot, TryCast(oVoteSignals, CVoteLineBase))
                         End If
 
                     End If
