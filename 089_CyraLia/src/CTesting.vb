@@ -96,6 +96,7 @@ Public Class CTesting
         Dim nNumControls As Integer
         Dim bVELVOTRO As Boolean
         Dim lID As Integer
+        Dim oTemplateBefore As CIni = Nothing
         Try
             Dim oFrm As frmChartOptions
             Dim oControl As Control
@@ -112,7 +113,7 @@ Public Class CTesting
             TestTemplateCloneSave(oTemplate, bErrorOnFailure, lNumTests, lNumFailed)
 
             ' The template as it was, to restore at the end (the options form saves each change).
-            Dim oTemplateBefore As New CIni
+            oTemplateBefore = New CIni
             goChartTemplateMgr.GetTemplate(sTemplate, False).SaveEx(oTemplateBefore)
 
             oFrm = New frmChartOptions
@@ -200,20 +201,23 @@ Public Class CTesting
 
             oFrm.Dispose()
 
-            'Now restore the template
-            goChartTemplateMgr.GetTemplate(sTemplate, False).Load(oTemplateBefore)
-            goChartTemplateMgr.GetTemplate(sTemplate, False).Save()
-            goChartTemplateMgr.GetTemplate(sTemplate, False).Refresh()
-
             goProcess.ProcessMajor = ""
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            'Now restore the template (also when a check stopped the test)
+            If Not oTemplateBefore Is Nothing Then
+                goChartTemplateMgr.GetTemplate(sTemplate, False).Load(oTemplateBefore)
+                goChartTemplateMgr.GetTemplate(sTemplate, False).Save()
+                goChartTemplateMgr.GetTemplate(sTemplate, False).Refresh()
+            End If
         End Try
     End Sub
 
     Public Sub TestDuplicatePlots(ByVal bErrorOnFailure As Boolean, ByRef lNumTests As Integer, ByRef lNumFailed As Integer, ByRef oTemplate As CChartTemplate)
         Dim sNativeInfo As String = String.Empty
+        Dim oTemplateBefore As CIni = Nothing
         Try
             Dim colPlots As CPlotTemplateCollectionCore
             Dim lID As Integer
@@ -221,6 +225,10 @@ Public Class CTesting
             Dim lNumPlotsEnd As Integer
             Dim oChartOptionsFrm As frmChartOptions
             Dim lNumOption As Integer
+
+            ' The template as it was, put back at the end (the duplicates are the test's own).
+            oTemplateBefore = New CIni
+            oTemplate.SaveEx(oTemplateBefore)
 
             colPlots = New CPlotTemplateCollectionCore
             oTemplate.GetPlots(colPlots)
@@ -265,6 +273,12 @@ Public Class CTesting
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If Not oTemplateBefore Is Nothing Then
+                oTemplate.Load(oTemplateBefore)
+                oTemplate.Save()
+                oTemplate.Refresh()
+            End If
         End Try
     End Sub
 

@@ -70,7 +70,8 @@ Public Class ChartMouseTests
         Assert.Equal(sBefore, LoggedErrors())
         oPlots = New CyraLia.CPlotTemplateCollectionCore
         oTemplate.GetPlots(oPlots)
-        Assert.True(Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("MACD"))))
+        Dim sPlots As String = String.Join(", ", CType(Member(Chart(oWindow), "mcolPlots"), IEnumerable).Cast(Of Object)().Select(Function(o) CStr(o.ProgID) & If(o.GetChild() Is Nothing, " (no child)", "")))
+        Assert.True(Enumerable.Range(0, oPlots.Count).Any(Function(i) oPlots.Item(i).ProgID = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("MACD"))), sPlots)
         CloseChart(oWindow)
     End Sub
 
