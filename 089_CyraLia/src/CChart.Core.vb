@@ -498,6 +498,7 @@ Partial Public Class CChart
                 If moTemplate.ShowStops Then DrawStops(False, True)
                 If mbShowPatterns Then DrawPatterns(False, True)
             End If
+            DrawTargets()
             mbDirtyScale = True
             SetDirty("ApplyTemplate")
             If bRender AndAlso Not moPicture Is Nothing Then moPicture.Refresh()

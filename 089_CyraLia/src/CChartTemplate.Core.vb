@@ -129,7 +129,8 @@ Partial Public Class CChartTemplate
     Private mnHorizontalMargin As Integer
     Private mbAdjustVerticalScale As Boolean
     Private mbTradeScopePlotHistorical As Boolean
-    Private mbShowBidAsk As Boolean
+    ''' <summary>The statistics strip shows the fields chosen on the Statistics tab (none until chosen).</summary>
+    Private mbShowBidAsk As Boolean = True
     Private mbLogScale As Boolean
     Private mbScaleAtLeft As Boolean
     Private mnDateScalePixelOffset As Integer

@@ -148,7 +148,8 @@ Partial Friend Class frmChartOptions
         Next
 
         cmbTargetMethod.Items.Clear()
-        cmbTargetMethod.Items.AddRange(New Object() {TL("Fibonacci"), TL("Price swings"), TL("ATR")})
+        ' In the order of enuTargetMethod, the dynamic target's presets.
+        cmbTargetMethod.Items.AddRange(New Object() {TL("Fibonacci"), TL("Tirone"), TL("Fibonacci extensions"), TL("Custom")})
 
         For Each oCombo As ComboBox In mcolFieldCombos
             oCombo.Items.Clear()
