@@ -97,6 +97,7 @@ Public Class CTesting
         Dim bVELVOTRO As Boolean
         Dim lID As Integer
         Dim oTemplateBefore As CIni = Nothing
+        Dim sDefaultBefore As String = Nothing
         Try
             Dim oFrm As frmChartOptions
             Dim oControl As Control
@@ -113,6 +114,7 @@ Public Class CTesting
             TestTemplateCloneSave(oTemplate, bErrorOnFailure, lNumTests, lNumFailed)
 
             ' The template as it was, to restore at the end (the options form saves each change).
+            sDefaultBefore = goChartTemplateMgr.DefaultTemplate
             oTemplateBefore = New CIni
             goChartTemplateMgr.GetTemplate(sTemplate, False).SaveEx(oTemplateBefore)
 
@@ -206,8 +208,9 @@ Public Class CTesting
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
-            'Now restore the template (also when a check stopped the test)
+            'Now restore the template and the default one (also when a check stopped the test)
             If Not oTemplateBefore Is Nothing Then
+                goChartTemplateMgr.DefaultTemplate = sDefaultBefore
                 goChartTemplateMgr.GetTemplate(sTemplate, False).Load(oTemplateBefore)
                 goChartTemplateMgr.GetTemplate(sTemplate, False).Save()
                 goChartTemplateMgr.GetTemplate(sTemplate, False).Refresh()

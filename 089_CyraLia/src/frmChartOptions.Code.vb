@@ -1235,10 +1235,8 @@ Partial Friend Class frmChartOptions
             If chkDefaultTemplate.Checked Then
                 moTemplateMgr.DefaultTemplate = moTemplate.Name
             ElseIf String.Compare(moTemplateMgr.DefaultTemplate, moTemplate.Name, True) = 0 Then
-                ' There is always a default template: unchecking it keeps it.
-                mbInit = True
-                chkDefaultTemplate.Checked = True
-                mbInit = False
+                ' No default template: new charts take a plain one (the manager's own case).
+                moTemplateMgr.DefaultTemplate = ""
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
