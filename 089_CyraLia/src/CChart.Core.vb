@@ -402,6 +402,7 @@ Partial Public Class CChart
             If Not moPicture Is Nothing Then ReLoadGraphs()
             ' The template's plots (and stops and patterns) on the new data.
             If Not moDP Is Nothing Then ApplyTemplate(False, True, CChartTemplate.enuTemplateUpdate.enuAllPlots)
+            DrawTradePlans(False, True)
             mbDirtyScale = True
             SetDirty("Initialize")
             RaiseEvent UpdateTitle(GetTitle())
@@ -523,7 +524,7 @@ Partial Public Class CChart
         SetDirty("ShowPatterns")
     End Sub
 
-    ''' <summary>Plots the template's plottables again, each in the pane the template gives it.</summary>
+    ''' <summary>Plots the template's plottables again, each in the pane the template gives it, and the trade plan plot.</summary>
     Private Sub LoadTemplatePlots()
         Dim oPlots As New CPlotTemplateCollectionCore
         TerminatePlots()
@@ -542,6 +543,7 @@ Partial Public Class CChart
             End If
         Next
         oPlots.Dispose()
+        DrawTradePlans(False, True)
     End Sub
 
     ''' <summary>Writes the chart's plots into its template, and saves the template when asked.</summary>

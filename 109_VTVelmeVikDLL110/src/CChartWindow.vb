@@ -18,6 +18,7 @@ Friend Class CChartWindow
     Private moSurface As CGDIPlus
     Private ReadOnly moChart As New CChart
     Private moRTData As CRTData
+    ''' <summary>The symbol's analysis, which the chart's plots of trade plans ask for.</summary>
     Private moAnalysis As CAnalyze
     Private mtSymbol As tSymbol
     Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily

@@ -537,8 +537,9 @@ Partial Public Class CVTLaunch
         Next
     End Sub
 
-    ''' <summary>The symbol's row changed: its charts are drawn again.</summary>
+    ''' <summary>The symbol's row changed: it shows its values anew, its charts are drawn again.</summary>
     Public Sub frmFocusListRefreshRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListRefreshRow
+        If Not moMain Is Nothing Then moMain.FocusList.DataChanged(sSymbol)
         ChartBookReload(False, sSymbol)
     End Sub
 
@@ -703,8 +704,12 @@ Partial Public Class CVTLaunch
         If Not moMain Is Nothing Then moMain.UI.UpdateTradeViewUI()
     End Sub
 
+    ''' <summary>The PrivoTra methods the loader listed, kept for the main window (the loader lists them before it exists).</summary>
+    Private masPrivoTraMethods() As String
+
     Public Sub UpdatePrivoTraUI(ByRef asPrivoTraMethods() As String) Implements IOTProcessCallback.UpdatePrivoTraUI
-        If Not moMain Is Nothing Then moMain.UI.UpdatePrivoTraUI(asPrivoTraMethods)
+        masPrivoTraMethods = asPrivoTraMethods
+        If Not moMain Is Nothing Then moMain.UI.UpdatePrivoTraUI(asPrivoTraMethods) : moMain.UI.SelectPrivoTraForProfile()
     End Sub
 
     ''' <summary>The signal watch's automatic mode ended (its timer's window closed).</summary>

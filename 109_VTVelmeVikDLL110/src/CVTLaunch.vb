@@ -75,8 +75,24 @@ Partial Public Class CVTLaunch
             goGlobals.AutoTesting = (InStr(msCommandArgs, "/AutoBuild", CompareMethod.Text) > 0)
             goGlobals.Mode = enuMode.STARTUP_MODE
             Log("Starting: {0} {1}", sAppPath, msCommandArgs)
+            RegisterAppPath()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The program's folder under its App Paths key (as its installation sets it), where the version
+    ''' checker finds the program's files.
+    ''' </summary>
+    Private Sub RegisterAppPath()
+        Try
+            Using oKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & Path.GetFileName(Application.ExecutablePath))
+                oKey.SetValue("", Application.ExecutablePath)
+                oKey.SetValue("Path", AppPath.TrimEnd("\"c))
+            End Using
+        Catch ex As Exception
+            Log("App Paths not registered: {0}", ex.Message)
         End Try
     End Sub
 
@@ -95,6 +111,7 @@ Partial Public Class CVTLaunch
             If Not StartLibraries() Then Return False
 
             moMain = New CVTMain(Me, oUI)
+            If Not masPrivoTraMethods Is Nothing Then UpdatePrivoTraUI(masPrivoTraMethods)
             ' From here the window's menus, timers and events reach the object.
             oLib.Init(moMain)
             If Not moMain.Start() Then Return False
@@ -184,6 +201,9 @@ Partial Public Class CVTLaunch
         moChartTemplateMgr.EditChartBehaviour = CType(goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "EditChartBehaviour", CInt(moChartTemplateMgr.EditChartBehaviour)), CyraLia.CChartTemplateMgr.enuEditChart)
         If Len(moChartTemplateMgr.DefaultTemplate) = 0 AndAlso Not moChartTemplateMgr.GetTemplate("Default", False) Is Nothing Then moChartTemplateMgr.DefaultTemplate = "Default"
         goEasySetupManager.Load(AppPath & "EasySetups")
+        ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
+        goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
+        goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
@@ -194,10 +214,18 @@ Partial Public Class CVTLaunch
         ' The brokerage engine: the paper accounts and the trade plans.
         StartBrokerage()
         goStrategyRunnerManager = New CStrategyRunnerManager
+        InitializeStrategyRunner()
 
         goProcess.ProcessMajor = String.Empty
         Return True
     End Function
+
+    ''' <summary>Strategy uploads and the server's signals sign in with the user of the data settings.</summary>
+    Friend Sub InitializeStrategyRunner()
+        Dim sUser As String = String.Empty, sPassword As String = String.Empty
+        CDBUtils.GetNSLogin(sUser, sPassword)
+        goStrategyRunnerManager.Initialize(sUser, sPassword)
+    End Sub
 
     ''' <summary>The profile used last (the first of the recent profiles), else the default one.</summary>
     Friend Function LastProfilePath() As String
@@ -265,9 +293,12 @@ Partial Public Class CVTLaunch
         oDataServer.InitializeDataFeedSettings()
     End Sub
 
-    ''' <summary>Where the OmniData history and lists are kept.</summary>
+    ''' <summary>
+    ''' Where the OmniData history and lists are kept: DALRIZA.INI's [OmniData] Path, else the OmniData
+    ''' folder beside the program folder, as the data maintenance (044) finds it.
+    ''' </summary>
     Friend Function OmniDataPath() As String
-        Dim sPath As String = AppPath & "OmniData"
+        Dim sPath As String = CIni.LoadStringFromIni(QuariVex.GetDalrizaIniFile(), "OmniData", "Path", Path.Combine(Path.GetDirectoryName(AppPath.TrimEnd("\"c)), "OmniData"))
         Directory.CreateDirectory(sPath)
         Return sPath
     End Function

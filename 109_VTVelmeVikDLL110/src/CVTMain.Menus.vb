@@ -82,31 +82,6 @@ Partial Public Class CVTMain
         modMain.goDataServer.FreeReference(oData, Nothing)
     End Function
 
-    ''' <summary>The correlation of two symbols' daily closes over the bars both have.</summary>
-    Private Function Correlation(ByVal tOne As tSymbol, ByVal tOther As tSymbol) As Double
-        Dim oData1 As CRTData = modMain.goDataServer.GetReference(tOne.sSymbol, tOne.sCountry, tOne.sExchange, tOne.nSymbolType, Nothing)
-        Dim oData2 As CRTData = modMain.goDataServer.GetReference(tOther.sSymbol, tOther.sCountry, tOther.sExchange, tOther.nSymbolType, Nothing)
-        Try
-            Dim oDP1 As IOTDP = oData1.DPObject(enuPeriodicity.enuPeriodDaily, 1), oDP2 As IOTDP = oData2.DPObject(enuPeriodicity.enuPeriodDaily, 1)
-            If oDP1 Is Nothing OrElse oDP2 Is Nothing Then Return 0
-            Dim nNum As Integer = Math.Min(oDP1.NumRec, oDP2.NumRec)
-            If nNum < 3 Then Return 0
-            Dim af1(nNum - 1), af2(nNum - 1) As Double
-            For n As Integer = 0 To nNum - 1
-                af1(n) = oDP1.Close(oDP1.NumRec - nNum + n) : af2(n) = oDP2.Close(oDP2.NumRec - nNum + n)
-            Next
-            Dim f1 As Double = af1.Average(), f2 As Double = af2.Average(), fCov, fVar1, fVar2 As Double
-            For n As Integer = 0 To nNum - 1
-                fCov += (af1(n) - f1) * (af2(n) - f2) : fVar1 += (af1(n) - f1) ^ 2 : fVar2 += (af2(n) - f2) ^ 2
-            Next
-            If fVar1 = 0 OrElse fVar2 = 0 Then Return 0
-            Return fCov / Math.Sqrt(fVar1 * fVar2)
-        Finally
-            modMain.goDataServer.FreeReference(oData1, Nothing)
-            modMain.goDataServer.FreeReference(oData2, Nothing)
-        End Try
-    End Function
-
     ''' <summary>A chart in a window of its own (089's floating chart window).</summary>
     Private Sub PlotFloating(ByVal sSymbol As String)
         Dim tSymbol As tSymbol
@@ -127,10 +102,14 @@ Partial Public Class CVTMain
     End Sub
 
     Private Function SelectedPosition() As IPosition
-        Dim tSymbol As tSymbol = SelectedSymbol()
+        Return OpenPosition(SelectedSymbol().sSymbol)
+    End Function
+
+    ''' <summary>The default broker's open position in the symbol (Nothing when it holds none).</summary>
+    Friend Shared Function OpenPosition(ByVal sSymbol As String) As IPosition
         If goBrokerManager Is Nothing OrElse goBrokerManager.DefaultBroker Is Nothing Then Return Nothing
         For Each oPosition As IPosition In goBrokerManager.DefaultBroker.OpenPositionCollection.SubPositions
-            If String.Compare(oPosition.Symbol, tSymbol.sSymbol, True) = 0 Then Return oPosition
+            If String.Compare(oPosition.Symbol, sSymbol, True) = 0 Then Return oPosition
         Next
         Return Nothing
     End Function
@@ -139,9 +118,19 @@ Partial Public Class CVTMain
         Dim tSymbol As tSymbol = SelectedSymbol()
         If goAlertManager Is Nothing Then Return Nothing
         For Each oAlert As IAlert In Alerts()
-            If String.Compare(oAlert.Symbol, tSymbol.sSymbol, True) = 0 Then Return oAlert
+            If String.Compare(oAlert.Symbol, tSymbol.sSymbol, True) = 0 OrElse String.Compare(oAlert.Symbol, tSymbol.sGroup, True) = 0 Then Return oAlert
         Next
         Return Nothing
+    End Function
+
+    ''' <summary>The alerts' popup, shown when the focus list's symbol (or its group) has an alert.</summary>
+    Friend Function PopupAlerts() As Boolean
+        If goAlertManager Is Nothing OrElse SelectedAlert() Is Nothing Then Return False
+        Dim colFired As List(Of VTBrokerageEngine110.CVTAlert) = Alerts().Cast(Of VTBrokerageEngine110.CVTAlert)().Where(Function(a) a.Fired).ToList()
+        Dim bAcknowledged As Boolean = colFired.Any(Function(a) a.Acknowledged), bUnacknowledged As Boolean = colFired.Any(Function(a) Not a.Acknowledged)
+        Dim bWatchList As Boolean = AlertMgr().WatchList.Count > 0
+        CType(moUI, IVTMDIMainUIPopup).PopupAlertsMenu(True, True, True, bAcknowledged, bAcknowledged, bUnacknowledged, bUnacknowledged, bWatchList, bWatchList)
+        Return True
     End Function
 
     Private Function Alerts() As List(Of IAlert)
@@ -163,26 +152,22 @@ Partial Public Class CVTMain
         Return CType(goAlertManager, VTBrokerageEngine110.CVTAlertManager)
     End Function
 
-    ''' <summary>A game on the made market: the paper account's session from the playback's date.</summary>
-    Private Sub StartGame()
-        If goBrokerManager.GameControl Is Nothing Then Exit Sub
-        goBrokerManager.GameControl.StartGameSession(If(goGlobals.LabModeStartDate = Date.MinValue, Today, goGlobals.LabModeStartDate), 100000, 100, True)
-    End Sub
-
-    ''' <summary>The chart book's page in use (the profile's, else the first page).</summary>
+    ''' <summary>The chart book's page in use (the profile's, else the first page), its folder made when it has none yet.</summary>
     Private Function CurrentPage() As String
         Dim sPage As String = goProfile.ChartBookPage
         If Len(sPage) = 0 Then
             sPage = TL("Page 1")
-            CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
             goProfile.ChartBookPage = sPage
         End If
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sPage)
         Return sPage
     End Function
 
     ''' <summary>A column of the focus list is shown, or hidden (the profile's Columns settings).</summary>
     Private Sub ToggleColumn(ByVal sColumn As String)
         If Len(sColumn) = 0 Then Exit Sub
+        ' Choosing an OmniVest column signs in to OmniVest again (when not signed in).
+        If sColumn.StartsWith("OV") Then mbOmniVestTried = False
         goProfileIni.SaveData("Columns", sColumn, Not goProfileIni.LoadData("Columns", sColumn, CFocusList.IsDefaultColumn(sColumn)))
         RefreshFocusList()
     End Sub
@@ -194,16 +179,11 @@ Partial Public Class CVTMain
         RefreshFocusList()
     End Sub
 
-    ''' <summary>The geometry server (the measures of the symbols' shapes): the stand-in of 077 on this machine.</summary>
+    ''' <summary>The geometry scan servers (the measures of the symbols' shapes and clocks) are enabled, or disabled.</summary>
     Private Sub SetGeometryServer(ByVal bEnable As Boolean)
-        goGlobals.GeometryServer = bEnable
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", bEnable)
-        CType(moUI, IVTMDIMainUIPopup).mnuPopupLeadingIndicatorEnableGeometryServerVisible = Not bEnable
-        CType(moUI, IVTMDIMainUIPopup).mnuPopupLeadingIndicatorDisableGeometryServerVisible = bEnable
-        Dim oSecurity As VTIndi110.CSecurity = moLaunch.moSecurity
-        moUI.UpdateMenuStatus(bEnable, oSecurity.AuthorizedFulcrum, False, oSecurity.AuthorizedMoneyZone, False,
-                              oSecurity.AuthorizedTradeScope, oSecurity.AuthorizedDalveDex, oSecurity.AuthorizedETFTrader, oSecurity.AuthorizedOptionsModule, oSecurity.AuthorizedDynamicTarget,
-                              oSecurity.AuthorizedPrivoTra, oSecurity.AuthorizedTradeEqualizer, False, goGlobals.DalrizaInternal)
+        If bEnable Then ConnectGeometryServer() Else DisconnectGeometryServer()
+        RefreshFocusList()
     End Sub
 
     Private Sub OpenDocument(ByVal sPath As String)
@@ -517,10 +497,11 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
+        ' The broker closes the position with an order (its trade plan is taken off first).
         Dim oPosition As IPosition = SelectedPosition()
         If oPosition Is Nothing Then Exit Sub
         Dim sError As String = String.Empty
-        goBrokerManager.GlobalTradePlanManager.CloseTradePlan(oPosition.AccountName, oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, True, sError)
+        If Not goBrokerManager.DefaultBroker.CloseSubPosition(oPosition, sError) Then MsgBox(sError, MsgBoxStyle.Exclamation)
     End Sub
 
     Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick
@@ -587,8 +568,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuViewPrivoTraMethodClick() Implements IVTMDIMain.mnuViewPrivoTraMethodClick
-        ' The PrivoTra method chosen on the toolbar (the profile's settings) is run again.
-        goBrokerManager.GlobalTradePlanManager.RefreshTradeThrottle(True)
+        ' The PrivoTra method chosen on the toolbar (the profile's settings) is shown.
+        goBrokerManager.GlobalTradePlanManager.ShowTradeThrottle(Today, False, False)
     End Sub
 
     Public Sub mnuViewPrivoTraClick() Implements IVTMDIMain.mnuViewPrivoTraClick
@@ -604,6 +585,7 @@ Partial Public Class CVTMain
         If MsgBox(TL("Delete the profile %1?", IO.Path.GetFileNameWithoutExtension(sPath)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
         IO.File.Delete(sPath)
         moUI.InitializeProfileList()
+        moUI.UpdateRecentFileList(goProfile.ProfileDatabase)
     End Sub
 
     Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
@@ -690,11 +672,13 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
-        ' The data settings' feed is signed in to.
+        ' The data settings' feed is signed in to (again while the user asks to retry); once signed in, the symbols' data is streamed.
         Dim sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost As String
         Dim nTimeout As Short
         CType(moLaunch, IOTProcessCallback).GetLoginInfo(sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost, nTimeout)
-        If VTProcess110.modMain.goDataServer.InitializeRealtime(sService, sFeed, sLibrary, sProgID, sHost, sUser, sPassword, nTimeout) Then
+        Do While VTProcess110.modMain.goDataServer.InitializeRealtime(sService, sFeed, sLibrary, sProgID, sHost, sUser, sPassword, nTimeout)
+        Loop
+        If VTProcess110.modMain.goDataServer.RTInitialized Then
             VTProcess110.modMain.goDataServer.StartRTProcessing(True)
             moUI.mnuToolsInitializeDatafeedCaption = TL("Reconnect Datafeed")
         End If
@@ -749,10 +733,22 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        ' The CD keys are checked by the vendor's licence server, which refuses here: the licence stays as it is.
-        Dim bEnterCDKeys, bDoNotAskAgain As Boolean
-        moLaunch.moCoreLib.InitializefrmCDKey(goGlobals.goIni.LoadData("Registration", "Name", ""), bEnterCDKeys, bDoNotAskAgain)
-        If bEnterCDKeys Then moLaunch.moSecurity.Initialize()
+        ' The user's ID and password go to the vendor's licence server (the web service's customer
+        ' lookup), which gives the customer's name and CD keys; it refuses here: the licence stays as it is.
+        Dim sDalrizaID As String = goGlobals.goIni.LoadData("Registration", "DalrizaID", ""), sPassword As String = String.Empty
+        Dim oForm As New CyraLia.frmGetMyCDKeys
+        If Not oForm.ShowUI(sDalrizaID, sPassword) Then Exit Sub
+        Dim bAnyNewKey, bGXTrader As Boolean, sName As String = String.Empty, lCustNum As Integer, sDalrizaPW As String = String.Empty
+        Dim bFound As Boolean = CType(moLaunch.moSignalWatch, IOTSignalWatch).GetMyCDKeys(sDalrizaID, sPassword, bAnyNewKey, sName, lCustNum, bGXTrader, sDalrizaPW)
+        oForm.HideUI()
+        If Not bFound Then
+            MsgBox(TL("The registration of %1 was not accepted.", sDalrizaID), MsgBoxStyle.Exclamation, TL("Registration"))
+            Exit Sub
+        End If
+        goGlobals.goIni.SaveData("Registration", "DalrizaID", sDalrizaID)
+        goGlobals.goIni.SaveData("Registration", "DalrizaPW", sDalrizaPW)
+        goGlobals.goIni.SaveData("Registration", "Name", sName)
+        If bAnyNewKey Then moLaunch.moSecurity.Initialize()
     End Sub
 
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
@@ -1102,19 +1098,16 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeClick
-        ' A game against the market with the server: its profile opens in the game mode.
-        goGlobals.ServerGameMode = True
-        goGlobals.Mode = enuMode.GAME_MODE
-        StartGame()
+        ' A game session of the trading simulator's server, run by this instructor.
+        StartInstructorGame()
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeAsStudentClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeAsStudentClick
-        goGlobals.ServerGameMode = True
-        goGlobals.Mode = enuMode.GAME_MODE
-        StartGame()
+        StartStudentGame()
     End Sub
 
     Public Sub mnuPopupTransformMultiplierEndSimulationClick() Implements IVTMDIMain.mnuPopupTransformMultiplierEndSimulationClick
+        If Not moSimulator Is Nothing AndAlso moSimulator.InSimulationSession AndAlso moSimulator.IsInstructor Then moSimulator.StopTradingSession()
         If Not goBrokerManager.GameControl Is Nothing Then goBrokerManager.GameControl.EndGameSession()
         goGlobals.ServerGameMode = False
         goGlobals.Mode = enuMode.REAL_MODE
@@ -1146,31 +1139,50 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupAddMarketScanGroupClick() Implements IVTMDIMain.mnuPopupAddMarketScanGroupClick
-        ' A group of a market scan's symbols (the scans' lists).
+        ' A group of a MarketScans scan's symbols: the scan chosen in 092's dialog among the scans' manager's lists.
         If goMarketScans Is Nothing Then Exit Sub
-        CType(moLaunch, IOTProcessCallback).InitializeServerScans()
+        Dim sGroup As String = String.Empty, sScan As String = String.Empty, sScanId As String = String.Empty
+        Using oForm As New QuariVex.frmAddMarketScansGroup
+            If Not oForm.GetMarketScan(sGroup, sScan, sScanId) Then Exit Sub
+        End Using
+        Dim atSymbols() As tSymbol = Nothing
+        goMarketScans.GetListSymbols(sScanId, atSymbols)
+        AddGroup(sGroup, atSymbols)
+    End Sub
+
+    ''' <summary>The symbols (as the profile, the symbols database or else the name given knows them) join the focus list in the group.</summary>
+    Private Sub AddGroup(ByVal sGroup As String, ByVal atSymbols As IEnumerable(Of tSymbol))
+        For Each tFound As tSymbol In atSymbols
+            Dim tDP, tSymbol As tSymbol
+            If CType(moLaunch, IOTProcessCallback).ResolveSymbolEx(tFound.sSymbol, tFound.sCountry, tFound.sExchange, enuSymbolType.enuSymbolTypeStock, tDP, tSymbol) Then MoveToGroup(tSymbol, sGroup, True)
+        Next
         RefreshFocusList()
     End Sub
 
     Public Sub mnuPopupAddCorrelatedGroupClick() Implements IVTMDIMain.mnuPopupAddCorrelatedGroupClick
-        ' A group of the symbols moving with the selected one (their closes' correlation over the chart's bars).
-        Dim tSymbol As tSymbol = SelectedSymbol()
-        If Len(tSymbol.sSymbol) = 0 Then Exit Sub
-        Dim sGroup As String = tSymbol.sSymbol & " " & TL("Correlated")
-        For Each tOther As tSymbol In AllSymbols()
-            If String.Compare(tOther.sSymbol, tSymbol.sSymbol, True) <> 0 AndAlso Correlation(tSymbol, tOther) > 0.7 Then MoveToGroup(tOther, sGroup, True)
+        ' A group for the selected symbol: its peers as the analytics server ranks them (092's window,
+        ' signed in with the user of the data settings) join the focus list under the group's name.
+        Dim sUser As String = String.Empty, sPassword As String = String.Empty
+        CDBUtils.GetNSLogin(sUser, sPassword)
+        Dim sSymbol As String = SelectedSymbol().sSymbol, sGroup As String = String.Empty, atSymbols() As tSymbol = Nothing, nNumSymbols As Integer
+        If Not New QuariVex.frmAddGroupForSymbol().GetGroup(sUser, sPassword, False, sSymbol, sGroup, atSymbols, nNumSymbols) Then Exit Sub
+        Dim bGroupAdded, bExists As Boolean
+        For Each tMember As tSymbol In atSymbols.Take(nNumSymbols)
+            goWorld.AddSymbol(tMember.sSymbol, tMember.sCountry, tMember.sExchange, tMember.nSymbolType, tMember.sSymbol, tMember.sSymbol, sGroup, 0, CType(moLaunch, IOTProcessCallback).GetDefaultDataSource(), "", bGroupAdded, bExists, True)
         Next
+        CType(goWorld, CWorld).SelectedGroup = sGroup
         RefreshFocusList()
     End Sub
 
     Public Sub mnuPopupBuildETFGroupClick() Implements IVTMDIMain.mnuPopupBuildETFGroupClick
-        ' A group of the ETFs of the selected symbol's group (the symbols database's funds of that industry).
-        Dim tSymbol As tSymbol = SelectedSymbol()
-        If Len(tSymbol.sGroup) = 0 Then Exit Sub
-        For Each tOther As tSymbol In AllSymbols().Where(Function(t) t.nSymbolType = enuSymbolType.enuSymbolTypeFund)
-            MoveToGroup(tOther, tSymbol.sGroup & " ETF", True)
-        Next
-        RefreshFocusList()
+        ' A group of the selected ETF's holdings by their weights: 092's Build ETF Group dialog asks the
+        ' analytics service, signed in as the data settings' OmniData user.
+        Dim sSymbol As String = SelectedSymbol().sSymbol, sGroup As String = String.Empty
+        Dim atSymbols() As tSymbol = Nothing, nNum As Integer
+        Using oForm As New QuariVex.frmAddGroupForSymbol
+            If Not oForm.GetGroup(goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_Username", ""), goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_Password", ""), True, sSymbol, sGroup, atSymbols, nNum) Then Exit Sub
+        End Using
+        AddGroup(sGroup, atSymbols.Take(nNum))
     End Sub
 
     Public Sub mnuPopupAddSectorClick() Implements IVTMDIMain.mnuPopupAddSectorClick
@@ -1188,8 +1200,10 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupAddoptionGroupClick() Implements IVTMDIMain.mnuPopupAddoptionGroupClick
-        ' The selected symbol's option chain joins the focus list as a group.
-        mnuPopupViewOptionChainClick()
+        ' The active chart's symbol's option chain, whose options join the focus list as a group of their own.
+        If moActive Is Nothing OrElse moActive.Data Is Nothing Then Exit Sub
+        Dim oWindow As IWindowInfo = Nothing
+        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), False, TL("%1 Options", moActive.Symbol.sSymbol), moActive.Symbol.sName, oWindow)
     End Sub
 
     Public Sub mnuPopupAddToWatchListClick() Implements IVTMDIMain.mnuPopupAddToWatchListClick
@@ -1224,7 +1238,7 @@ Partial Public Class CVTMain
     Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
         If moActive Is Nothing OrElse moActive.Data Is Nothing Then Exit Sub
         Dim oWindow As IWindowInfo = Nothing
-        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), False, CType(goWorld, CWorld).SelectedGroup, moActive.Symbol.sName, oWindow)
+        goBrokerManager.GlobalTradePlanManager.ShowOptionChain(CType(moActive.Data.DPObject(moActive.Periodicity, moActive.Compression), COTDPBase), True, CType(goWorld, CWorld).SelectedGroup, moActive.Symbol.sName, oWindow)
     End Sub
 
     Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
@@ -1237,7 +1251,7 @@ Partial Public Class CVTMain
 
     Public Sub mnuPopupCloseBasketPositionsClick() Implements IVTMDIMain.mnuPopupCloseBasketPositionsClick
         Dim sGroup As String = SelectedGroup()
-        If Len(sGroup) > 0 Then goBrokerManager.GlobalTradePlanManager.CloseBasket(False, sGroup, goBrokerManager.DefaultBroker.DefaultAccount.AccountName)
+        If Len(sGroup) > 0 Then goBrokerManager.TradePlanManager.CloseBasket(False, sGroup, goBrokerManager.DefaultBroker.DefaultAccount.AccountName)
     End Sub
 
     Public Sub mnuPopupFindSymbolClick() Implements IVTMDIMain.mnuPopupFindSymbolClick
@@ -1257,6 +1271,15 @@ Partial Public Class CVTMain
         End If
     End Sub
 
+    Private Sub PopupChartBook()
+        Dim oPopup As IVTMDIMainUIPopup = CType(moUI, IVTMDIMainUIPopup)
+        Dim bPage As Boolean = Directory.Exists(CSignalWatch.PageFolder(goProfile.ChartBookPage))
+        oPopup.mnuPopupChartBookRenameEnabled = bPage
+        oPopup.mnuPopupChartBookDeleteEnabled = bPage
+        oPopup.mnuPopupChartBookCopyLayoutEnabled = bPage
+        oPopup.PopupChartBookMenu()
+    End Sub
+
     Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
         If moActive Is Nothing Then Exit Sub
         Dim sPage As String = CurrentPage()
@@ -1264,8 +1287,11 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        ' The page goes; the book's first page left (none: a new one when next needed) is current.
         Dim sPage As String = CurrentPage()
-        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        If MsgBox(TL("Delete the page %1?", sPage), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
+        CType(moLaunch.moSignalWatch, IOTSignalWatch).DeletePage(sPage)
+        goProfile.ChartBookPage = If(Directory.GetDirectories(CSignalWatch.PageFolder("")).Select(Function(s) IO.Path.GetFileName(s)).OrderBy(Function(s) s).FirstOrDefault(), "")
     End Sub
 
     Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
@@ -1275,19 +1301,21 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
-        ' The page's charts get the active chart's template.
-        If moActive Is Nothing Then Exit Sub
-        For Each oWindow As CChartWindow In mcolWindows.Values
-            oWindow.Chart.Template = moActive.Chart.Template
-            oWindow.Chart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+        ' A new page (layout) named by the user, with the current page's charts, becomes current.
+        Dim sPage As String = CurrentPage()
+        Dim sNew As String = InputBox(TL("Name of the new layout:"), TL("Copy to New Layout"), TL("%1 Copy", sPage))
+        If Len(Trim(sNew)) = 0 OrElse Not CType(moLaunch.moSignalWatch, IOTSignalWatch).CreatePage(sNew) Then Exit Sub
+        For Each sFile As String In Directory.GetFiles(CSignalWatch.PageFolder(sPage))
+            File.Copy(sFile, IO.Path.Combine(CSignalWatch.PageFolder(sNew), IO.Path.GetFileName(sFile)))
         Next
+        goProfile.ChartBookPage = sNew
     End Sub
 
     Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
         Dim sPage As String = CurrentPage()
         Dim sNew As String = InputBox(TL("New name of the page %1:", sPage), TL("Rename Page"), sPage)
         If Len(Trim(sNew)) = 0 OrElse sNew = sPage Then Exit Sub
-        IO.Directory.Move(IO.Path.Combine(AppPath, "ChartBooks", sPage), IO.Path.Combine(AppPath, "ChartBooks", sNew))
+        IO.Directory.Move(CSignalWatch.PageFolder(sPage), CSignalWatch.PageFolder(sNew))
         goProfile.ChartBookPage = sNew
     End Sub
 
@@ -1327,22 +1355,57 @@ Partial Public Class CVTMain
         CType(moLaunch, IOTProcessCallback).GetLoginInfo(sService, sUser, sPassword, sLibrary, sProgID, sFeed, sHost, nTimeout)
         Dim oForm As New CyraLia.frmDataSettings
         oForm.Initialize(sService, sUser, sPassword, sFeed, goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "RTService_BatchDownload", True))
-        If ShowDialogForm(oForm) = DialogResult.OK Then VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
+        If ShowDialogForm(oForm) = DialogResult.OK Then
+            VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
+            moLaunch.InitializeStrategyRunner()
+        End If
     End Sub
 
+    ''' <summary>
+    ''' The groups' location is how the world lays the groups out (placed by itself or in so many
+    ''' rows or columns, their spacing and radius), as Map Options sets it. Backup keeps it in the
+    ''' profile; Restore brings the backup back and Reset the layout of a new installation, and the
+    ''' world is laid out again.
+    ''' </summary>
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        ' The groups' places (the focus list's order) are saved under another name.
-        goProfileIni.SaveData("GroupsLocation", "Backup", goProfileIni.LoadData("GroupsLocation", "Current", ""))
+        With modMain.goUserInterface
+            goProfileIni.SaveData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement))
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            goProfileIni.SaveData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            goProfileIni.SaveData("GroupsLocation", "MaxRadius", .MaxRadius)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            goProfileIni.SaveData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
     End Sub
 
     Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", goProfileIni.LoadData("GroupsLocation", "Backup", ""))
-        RefreshFocusList()
+        With modMain.goUserInterface
+            .SectorPlacement = CType(goProfileIni.LoadData("GroupsLocation", "SectorPlacement", CInt(.SectorPlacement)), enuSectorPlacement)
+            .SectorMaxRows = goProfileIni.LoadData("GroupsLocation", "SectorMaxRows", .SectorMaxRows)
+            .SectorMaxCols = goProfileIni.LoadData("GroupsLocation", "SectorMaxCols", .SectorMaxCols)
+            .MaxRadius = goProfileIni.LoadData("GroupsLocation", "MaxRadius", .MaxRadius)
+            .GroupSpacingX = goProfileIni.LoadData("GroupsLocation", "GroupSpacingX", .GroupSpacingX)
+            .GroupSpacingY = goProfileIni.LoadData("GroupsLocation", "GroupSpacingY", .GroupSpacingY)
+        End With
+        LayOutGroups()
     End Sub
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        goProfileIni.SaveData("GroupsLocation", "Current", "")
-        RefreshFocusList()
+        Dim oNew As IVTUserInterface = New CWorld(Nothing, Nothing)
+        With modMain.goUserInterface
+            .SectorPlacement = oNew.SectorPlacement
+            .SectorMaxRows = oNew.SectorMaxRows
+            .SectorMaxCols = oNew.SectorMaxCols
+            .MaxRadius = oNew.MaxRadius
+            .GroupSpacingX = oNew.GroupSpacingX
+            .GroupSpacingY = oNew.GroupSpacingY
+        End With
+        LayOutGroups()
+    End Sub
+
+    Private Sub LayOutGroups()
+        modMain.goUserInterface.SaveUserPreferences()
+        goWorld.UpdateWorld(True)
     End Sub
 
     Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
@@ -1395,6 +1458,7 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
+        ' While the feature is on, the playback's controls (the world's playback panel, its popup) show.
         moUI.mnuViewPlaybackFeatureChecked = Not moUI.mnuViewPlaybackFeatureChecked
         ' The playback's commands (play, pause, stop, bookmarks), as its panel offers them.
         If moUI.mnuViewPlaybackFeatureChecked Then CType(moUI, IVTMDIMainUIPopup).PopupPlaybackMenu() Else mnuPopupPlaybackStopClick()

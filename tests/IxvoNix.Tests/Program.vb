@@ -39,13 +39,14 @@ Friend Module Program
     Private Sub LayOut()
         For Each sFile As String In Directory.GetFiles(Path.Combine(msOut, "Dlls"))
             Dim sTo As String = Path.Combine(msDir, Path.GetFileName(sFile))
-            If Not File.Exists(sTo) Then File.Copy(sFile, sTo)
+            ' A data file the build made anew replaces the copy of an earlier run (an assembly in use is kept).
+            If Not File.Exists(sTo) OrElse (Path.GetExtension(sFile) <> ".dll" AndAlso File.GetLastWriteTimeUtc(sFile) > File.GetLastWriteTimeUtc(sTo)) Then File.Copy(sFile, sTo, True)
         Next
         Link(msDir, Path.Combine(msDir, "Dlls"))
         For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists"}
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then Link(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
-        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "OmniData", "Results", "VBA", "ChartTemplates"}
+        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "Results", "VBA", "TradeScope", "EasySetups", Path.Combine("..", "OmniData"), "ChartTemplates"}
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
@@ -142,6 +143,19 @@ Friend Module Program
         WaitFor(Function() Not oFound Is Nothing, 3)
         oTimer.Dispose()
         Return oFound
+    End Function
+
+    ''' <summary>The next visible window whose title fits (a dialog in its own message loop) is handed to fnFill.</summary>
+    Friend Function WhenShown(ByVal fnFits As Func(Of Form, Boolean), ByVal fnFill As Action(Of Form), Optional ByVal bRepeat As Boolean = False) As Timer
+        Dim oTimer As New Timer With {.Interval = 50}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oForm As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso fnFits(f))
+                                    If oForm Is Nothing Then Exit Sub
+                                    If Not bRepeat Then oTimer.Dispose()
+                                    fnFill(oForm)
+                                End Sub
+        oTimer.Start()
+        Return oTimer
     End Function
 
     Friend Function ErrorLog() As String
