@@ -47,9 +47,10 @@ Public Class ChartDrawingTests
         Assert.True(VTProcess110.modMain.goAnalyzeServer.AnalyzePatterns)
         ' The analysis the feature asked for is run here (the symbol timer's work).
         Dim colQueue As ICollection = CType(ChartMouseTests.Member(Converted(), "mcolSymbolCommands"), ICollection)
-        Do While colQueue.Count > 0
+        For nTick As Integer = 1 To 50
+            If colQueue.Count = 0 Then Exit For
             Converted().tmrProcessSymbolTimer()
-        Loop
+        Next
         Item("mnuViewPatternsFeature").PerformClick()
         Assert.Equal(0, fnPatterns())
         ChartMouseTests.CloseChart(oWindow)

@@ -5,9 +5,18 @@ Public Class ChartOptionsLayoutTests
 
     ''' <summary>Edit > Chart Options chosen; oSeen is given the options form (not another form a test left open).</summary>
     Private Shared Sub ChartOptions(ByVal oSeen As Action(Of Form))
-        Dim bDone As Boolean
+        Dim bDone As Boolean, nTicks As Integer
         Dim oTimer As New Timer With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
+                                    ' A modal box standing in its place after 5 s is closed, so the command returns.
+                                    nTicks += 1
+                                    If nTicks > 50 Then
+                                        oTimer.Stop()
+                                        For Each oForm As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToArray()
+                                            oForm.Close()
+                                        Next
+                                        Exit Sub
+                                    End If
                                     For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                         If oForm.Visible AndAlso oForm.GetType().Name = "frmChartOptions" Then
                                             oTimer.Stop()
@@ -25,6 +34,32 @@ Public Class ChartOptionsLayoutTests
         Item("mnuEditChartOptions").PerformClick()
         WaitFor(Function() bDone, 3)
         oTimer.Dispose()
+    End Sub
+
+    ''' <summary>Default template unchecked leaves the manager with no default template (a new chart takes a plain one); checked, the template is the default again.</summary>
+    <Fact>
+    Public Sub DefaultTemplateUncheckedLeavesNoDefaultTemplate()
+        Program.Main()
+        Dim oMgr As CyraLia.CChartTemplateMgr = CType(VelnoMex.modUtilityMain.goChartTemplateManager, CyraLia.CChartTemplateMgr)
+        Dim sBefore As String = oMgr.DefaultTemplate
+        Dim sUnchecked As String = Nothing, sChecked As String = Nothing, sTemplate As String = Nothing
+        Try
+            ChartOptions(
+                Sub(oForm As Form)
+                    Dim oCheck As CheckBox = CType(Ctl(oForm, "chkDefaultTemplate"), CheckBox)
+                    oCheck.Checked = True
+                    sTemplate = oMgr.DefaultTemplate
+                    oCheck.Checked = False
+                    sUnchecked = oMgr.DefaultTemplate
+                    oCheck.Checked = True
+                    sChecked = oMgr.DefaultTemplate
+                End Sub)
+        Finally
+            oMgr.DefaultTemplate = sBefore
+        End Try
+        Assert.False(String.IsNullOrEmpty(sTemplate))
+        Assert.Equal("", sUnchecked)
+        Assert.Equal(sTemplate, sChecked)
     End Sub
 
     <Fact>
