@@ -702,7 +702,8 @@ continue_for:
                                     End If
                                 End If
                             End If
-                            oIndicator.Plot(oDP, oIndicatorLib, oSystemPlot, oVoteSignals)
+                            ' The analysis's signals are no vote line (indicators then get none).
+                            oIndicator.Plot(oDP, oIndicatorLib, oSystemPlot, TryCast(oVoteSignals, CVoteLineBase))
                         End If
 
                     End If
@@ -819,8 +820,8 @@ continue_for:
         Dim j As Integer
 
         For j = 0 To oColl.Count - 1
-            If (StrComp(sProgID, oColl(j).ProgID, CompareMethod.Text) = 0) Then
-                oUnique.Add(nUnique, oColl(j).SubProgId)
+            If (StrComp(sProgID, oColl.Item(j).ProgID, CompareMethod.Text) = 0) Then
+                oUnique.Add(nUnique, oColl.Item(j).SubProgId)
                 nUnique = nUnique + 1
             End If
         Next

@@ -148,7 +148,8 @@ Partial Friend Class frmChartOptions
         Next
 
         cmbTargetMethod.Items.Clear()
-        cmbTargetMethod.Items.AddRange(New Object() {TL("Fibonacci"), TL("Price swings"), TL("ATR")})
+        ' In the order of enuTargetMethod, the dynamic target's presets.
+        cmbTargetMethod.Items.AddRange(New Object() {TL("Fibonacci"), TL("Tirone"), TL("Fibonacci extensions"), TL("Custom")})
 
         For Each oCombo As ComboBox In mcolFieldCombos
             oCombo.Items.Clear()
@@ -1234,10 +1235,8 @@ Partial Friend Class frmChartOptions
             If chkDefaultTemplate.Checked Then
                 moTemplateMgr.DefaultTemplate = moTemplate.Name
             ElseIf String.Compare(moTemplateMgr.DefaultTemplate, moTemplate.Name, True) = 0 Then
-                ' There is always a default template: unchecking it keeps it.
-                mbInit = True
-                chkDefaultTemplate.Checked = True
-                mbInit = False
+                ' No default template: new charts take a plain one (the manager's own case).
+                moTemplateMgr.DefaultTemplate = ""
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)

@@ -37,6 +37,10 @@ Partial Public Class CGDIPlus
         Friend sDescription As String
         Friend bEnabled As Boolean = True
         Friend ReadOnly colShapes As New List(Of Action(Of Graphics))
+        ''' <summary>The scale the buffer was last enabled with, and the scale its shapes were drawn in.</summary>
+        Friend nScale As Integer
+        Friend bDrawnScaled As Boolean
+        Friend tDrawnScale As TScaleDef
     End Class
 
     Private WithEvents moSurface As Control
@@ -173,8 +177,12 @@ Partial Public Class CGDIPlus
         moGraphics = Nothing
     End Sub
 
-    ''' <summary>A button pressed on the surface goes to the first graph under it that takes it.</summary>
+    ''' <summary>
+    ''' A button pressed on the surface goes to the first graph under it that takes it. The surface
+    ''' takes the focus, as a clicked window does, so the wheel and the keys come to it.
+    ''' </summary>
     Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
+        IOTPicture_AsyncSetFocus(0)
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
             If oGraph.MouseDown(nButton, nShift, fX, fY, 0, 0, Width, Height) Then
                 moSelectedGraph = oGraph
@@ -311,6 +319,7 @@ Partial Public Class CGDIPlus
         mcolBuffers(lHandle).bEnabled = bEnable
         If bEnable Then
             moCurrentBuffer = mcolBuffers(lHandle)
+            moCurrentBuffer.nScale = lScale
             mnCurrentScale = lScale
         ElseIf moCurrentBuffer Is mcolBuffers(lHandle) Then
             moCurrentBuffer = Nothing
@@ -327,7 +336,17 @@ Partial Public Class CGDIPlus
         If moBitmapGraphics Is Nothing OrElse Not mcolBuffers.ContainsKey(lHandle) Then Exit Sub
         Dim oBuffer As CBuffer = mcolBuffers(lHandle)
         If Not oBuffer.bEnabled Then Exit Sub
-        For Each oShape As Action(Of Graphics) In oBuffer.colShapes
+        Dim oRescale As Matrix = RescaleOf(oBuffer)
+        For Each oBufferShape As Action(Of Graphics) In oBuffer.colShapes
+            Dim oShape As Action(Of Graphics) = oBufferShape
+            If Not oRescale Is Nothing Then
+                oShape = Sub(g)
+                             Dim oSaved As Matrix = g.Transform
+                             g.MultiplyTransform(oRescale)
+                             oBufferShape(g)
+                             g.Transform = oSaved
+                         End Sub
+            End If
             If mbRendering Then
                 mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(oBuffer.nZOrder, oShape))
             Else
@@ -335,6 +354,25 @@ Partial Public Class CGDIPlus
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' A buffer keeps its shapes in the pixels of the scale they were drawn in. When the graph has
+    ''' since enabled it with another scale (the chart resized, zoomed or scrolled without drawing
+    ''' its bars again), the shapes are carried from the old scale's pixels to the new one's, as the
+    ''' picture maps a buffer's user coordinates through its current scale. Nothing when the scale
+    ''' is the same (or logarithmic).
+    ''' </summary>
+    Private Function RescaleOf(ByVal oBuffer As CBuffer) As Matrix
+        If Not oBuffer.bDrawnScaled OrElse Not mcolScales.ContainsKey(oBuffer.nScale) Then Return Nothing
+        Dim tOld As TScaleDef = oBuffer.tDrawnScale, tNew As TScaleDef = mcolScales(oBuffer.nScale)
+        If tOld.tDev = tNew.tDev AndAlso tOld.tUser = tNew.tUser Then Return Nothing
+        If tOld.bLog OrElse tNew.bLog OrElse tOld.tDev.Width = 0 OrElse tOld.tDev.Height = 0 OrElse tNew.tUser.Width = 0 OrElse tNew.tUser.Height = 0 Then Return Nothing
+        Dim fScaleX As Single = tOld.tUser.Width / tOld.tDev.Width * tNew.tDev.Width / tNew.tUser.Width
+        Dim fScaleY As Single = tOld.tUser.Height / tOld.tDev.Height * tNew.tDev.Height / tNew.tUser.Height
+        Dim fOffsetX As Single = tNew.tDev.X + (tOld.tUser.X - tOld.tDev.X * tOld.tUser.Width / tOld.tDev.Width - tNew.tUser.X) * tNew.tDev.Width / tNew.tUser.Width
+        Dim fOffsetY As Single = tNew.tDev.Bottom - (tOld.tUser.Y - tNew.tUser.Y + tOld.tDev.Bottom * tOld.tUser.Height / tOld.tDev.Height) * tNew.tDev.Height / tNew.tUser.Height
+        Return New Matrix(fScaleX, 0, 0, fScaleY, fOffsetX, fOffsetY)
+    End Function
 
     ''' <summary>Paints what the graph drew during Render, back to front (in drawing order within a layer).</summary>
     Private Sub PaintFrame()
@@ -559,6 +597,10 @@ Partial Public Class CGDIPlus
     ''' <summary>A shape goes into the current buffer, or straight onto the bitmap when there is none.</summary>
     Private Sub AddShape(ByVal oShape As Action(Of Graphics))
         If Not moCurrentBuffer Is Nothing AndAlso mbBufferDrawing Then
+            If moCurrentBuffer.colShapes.Count = 0 Then
+                moCurrentBuffer.bDrawnScaled = mcolScales.ContainsKey(mnCurrentScale)
+                If moCurrentBuffer.bDrawnScaled Then moCurrentBuffer.tDrawnScale = mcolScales(mnCurrentScale)
+            End If
             moCurrentBuffer.colShapes.Add(oShape)
         ElseIf mbRendering Then
             mcolFrame.Add(New KeyValuePair(Of enuZOrder, Action(Of Graphics))(enuZOrder.enuZOrderFront, oShape))
@@ -676,8 +718,12 @@ Partial Public Class CGDIPlus
         Dim oFormat As New StringFormat
         If (nFormat And enuTextFormat.enuTextFormatHCenter) <> 0 Then oFormat.Alignment = StringAlignment.Center
         If (nFormat And enuTextFormat.enuTextFormatRight) <> 0 Then oFormat.Alignment = StringAlignment.Far
-        If (nFormat And enuTextFormat.enuTextFormatVCenter) <> 0 Then oFormat.LineAlignment = StringAlignment.Center
-        If (nFormat And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far
+        ' As DrawText's flags: the vertical alignment holds for a single line only, else the text
+        ' starts at the top.
+        If (nFormat And enuTextFormat.enuTextFormatSingleLine) <> 0 Then
+            If (nFormat And enuTextFormat.enuTextFormatVCenter) <> 0 Then oFormat.LineAlignment = StringAlignment.Center
+            If (nFormat And enuTextFormat.enuTextFormatBottom) <> 0 Then oFormat.LineAlignment = StringAlignment.Far
+        End If
         If fWidth > 0 AndAlso fHeight > 0 Then
             Dim tRect As New RectangleF(x, y, fWidth, fHeight)
             AddShape(Sub(g) g.DrawString(sText, oTextFont, oBrush, tRect, oFormat))

@@ -83,9 +83,10 @@ Friend Class CChartWindow
             moRTData = modMain.goDataServer.GetReferenceVTEx(.sSymbol, If(Len(.sDisplaySymbol) > 0, .sDisplaySymbol, .sSymbol), .sName, .sCountry, .sExchange, .sGroup, .nSymbolType, sDataSource, sDataPath, True, True, moChart, Nothing)
         End With
         If Not moRTData Is Nothing Then moRTData.RequestAllMissingData(False, 0, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
-        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, Nothing)
+        ' The symbol's analysis (its signals, stops and patterns on the chart).
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, moChart)
         With tSymbol
-            moAnalysis = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+            moAnalysis = If(modMain.goAnalyzeServer Is Nothing, Nothing, modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, moChart))
         End With
         moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalysis, tSymbol, tSymbol, nPeriodicity, nCompression)
         If Not oOld Is Nothing AndAlso Not oOld Is moRTData Then modMain.goDataServer.FreeReference(oOld, moChart)
@@ -172,8 +173,9 @@ Friend Class CChartWindow
     ''' <summary>The chart lets go of its data and its surface.</summary>
     Friend Sub Close()
         If Not moRTData Is Nothing Then modMain.goDataServer.FreeReference(moRTData, moChart)
-        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, Nothing)
         moRTData = Nothing
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, moChart)
+        moAnalysis = Nothing
         If Not moSurface Is Nothing Then moSurface.Terminate()
         moSurface = Nothing
     End Sub

@@ -197,6 +197,9 @@ Partial Public Class CVTLaunch
         moCoreLib.InitError(AppPath, LOG_FILE, moBusy, moBusy)
         moCoreLib.InitCore(moVotingEngineLib, moPatternManager, moChartTemplateMgr)
         moChartTemplateMgr.Initialize(moSignalWatch)
+        ' New charts take the default template: the shipped one until the user chooses another.
+        moChartTemplateMgr.EditChartBehaviour = CType(goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "EditChartBehaviour", CInt(moChartTemplateMgr.EditChartBehaviour)), CyraLia.CChartTemplateMgr.enuEditChart)
+        If Len(moChartTemplateMgr.DefaultTemplate) = 0 AndAlso Not moChartTemplateMgr.GetTemplate("Default", False) Is Nothing Then moChartTemplateMgr.DefaultTemplate = "Default"
         goEasySetupManager.Load(AppPath & "EasySetups")
         ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
         goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
@@ -244,6 +247,10 @@ Partial Public Class CVTLaunch
         goProfileIni = New CIni(goProfile.ProfileDatabase, "Ini")
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(goProfile.ProfileDatabase)
         CWorld.CreateTables(goGlobals.gdbProfile)
+        ' The chart drawings of the profile's symbols.
+        If Not VTProcess110.modMain.goGraphicalObjects Is Nothing Then VTProcess110.modMain.goGraphicalObjects.Terminate()
+        VTProcess110.modMain.goGraphicalObjects = New CGraphicalObjects
+        VTProcess110.modMain.goGraphicalObjects.Initialize(goGlobals.gdbProfile)
         ' The profile's pattern settings (its Ini and CustomPatterns tables).
         moPatternManager.LoadSettings(goProfile.ProfileDatabase)
         goWorld = New CWorld(goProfile, Me)

@@ -13,6 +13,8 @@ Imports VTProcess110
 Partial Public Class CVTMain
 
     Private mbPlayback As Boolean
+    ''' <summary>The bar the playback has come to (MinValue before it starts).</summary>
+    Private mdPlaybackDate As Date = Date.MinValue
     Private mnTargetMode As enuTargetMode
     Private msRunningTest As String = String.Empty
     ''' <summary>The focus list's column whose header was clicked last (its popup's Remove and Width act on it).</summary>
@@ -236,7 +238,10 @@ Partial Public Class CVTMain
     Private Sub TileCharts(ByVal bHorizontal As Boolean)
         Dim colWindows As List(Of CChartWindow) = mcolWindows.Values.ToList()
         If colWindows.Count = 0 Then Exit Sub
+        ' The main window's area under its menu and toolbars (its content), on the screen.
         Dim oArea As Drawing.Rectangle = Screen.PrimaryScreen.WorkingArea
+        Dim oContent As ToolStripContainer = TryCast(CType(moUI, Control).Controls.Find("ToolStripContainer", True).FirstOrDefault(), ToolStripContainer)
+        If Not oContent Is Nothing Then oArea = oContent.ContentPanel.RectangleToScreen(oContent.ContentPanel.ClientRectangle)
         Dim nCount As Integer = colWindows.Count
         For nIndex As Integer = 0 To nCount - 1
             If bHorizontal Then
@@ -244,6 +249,8 @@ Partial Public Class CVTMain
             Else
                 colWindows(nIndex).Window.MoveIt(oArea.Left + nIndex * oArea.Width \ nCount, oArea.Top, oArea.Width \ nCount, oArea.Height)
             End If
+            ' Drawn at once at the new size.
+            colWindows(nIndex).Resize()
         Next
     End Sub
 
@@ -1061,8 +1068,33 @@ Partial Public Class CVTMain
 
     Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
         mbPlayback = False
+        mdPlaybackDate = Date.MinValue
         CType(moLaunch, IOTProcessCallback).ChartDate = Date.MinValue
         CType(moLaunch, IOTProcessCallback).ChartBookReload(True, String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The playback's step (the animation timer while playing): the charts move on one bar, up to
+    ''' the playback's date (the right edge of each chart, or its history bar as Tools > Options'
+    ''' Playback says); from the start it begins a chart's width before the last bar, and at the
+    ''' last bar it stops.
+    ''' </summary>
+    Private Sub StepPlayback()
+        Dim oChart As IGalmeLia = If(moActive Is Nothing, Nothing, CType(moActive.Chart, IGalmeLia))
+        If oChart Is Nothing OrElse oChart.DP Is Nothing OrElse oChart.DP.NumRec = 0 Then Exit Sub
+        Dim oDP As IOTDP = oChart.DP
+        Dim nRec As Integer = If(mdPlaybackDate = Date.MinValue, Math.Max(0, oDP.NumRec - 1 - oChart.NumRec), oDP.FindRecordByDate(mdPlaybackDate) + 1)
+        If nRec < 0 OrElse nRec >= oDP.NumRec Then
+            mnuPopupPlaybackStopClick()
+            moUI.tmrAnimationEnabled = False
+            Exit Sub
+        End If
+        mdPlaybackDate = oDP.Date(nRec)
+        Dim bHistoryBar As Boolean = goGlobals.goIni.LoadData("Options", "UseHistoryBar", False)
+        For Each oWindow As CChartWindow In mcolWindows.Values
+            If bHistoryBar Then oWindow.Chart.HistoryBarDate = mdPlaybackDate Else oWindow.Chart.RightDate = mdPlaybackDate
+            oWindow.Render()
+        Next
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeClick
@@ -1428,11 +1460,19 @@ Partial Public Class CVTMain
     Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
         ' While the feature is on, the playback's controls (the world's playback panel, its popup) show.
         moUI.mnuViewPlaybackFeatureChecked = Not moUI.mnuViewPlaybackFeatureChecked
-        If moUI.mnuViewPlaybackFeatureChecked Then CType(moUI, IVTMDIMainUIPopup).PopupPlaybackMenu()
+        ' The playback's commands (play, pause, stop, bookmarks), as its panel offers them.
+        If moUI.mnuViewPlaybackFeatureChecked Then CType(moUI, IVTMDIMainUIPopup).PopupPlaybackMenu() Else mnuPopupPlaybackStopClick()
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
         moUI.mnuViewPatternsFeatureChecked = Not moUI.mnuViewPatternsFeatureChecked
+        ' The analysis finds the charts' patterns (the pattern engine), which the charts draw.
+        modMain.goAnalyzeServer.AnalyzePatterns = moUI.mnuViewPatternsFeatureChecked
+        For Each oWindow As CChartWindow In mcolWindows.Values
+            If moUI.mnuViewPatternsFeatureChecked Then QueueSymbol(oWindow.Symbol, oWindow.Periodicity, oWindow.Compression, enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunPatterns)
+            oWindow.Chart.ShowPatterns(moUI.mnuViewPatternsFeatureChecked)
+            oWindow.Render()
+        Next
         goWorld.UpdatePlots()
     End Sub
 
