@@ -4,8 +4,8 @@
 -- country, exchange and type; futures and currencies take their contract terms from Commodities.
 -- A symbol's analysis reads its own strategies (Strategies, a list split by \), its open position
 -- (Pos) and its back-test dates (BTStart, BTEnd) from its row. It lists only the example profile's
--- made stock ACME (PROFILES\Default.vtp, Data\ACME.csv), whose analysis reads its row: a symbol that
--- is not listed keeps CSymbol's defaults.
+-- made stocks ACME and BOLT (PROFILES\Default.vtp, Data\ACME.csv, Data\BOLT.csv), whose analysis
+-- reads their rows: a symbol that is not listed keeps CSymbol's defaults.
 BEGIN;
 
 CREATE TABLE [Stocks] ([Symbol] TEXT(20) COLLATE NOCASE NOT NULL, [Country] TEXT(10) COLLATE NOCASE NOT NULL, [Exchange] TEXT(50) COLLATE NOCASE NOT NULL, [SymbolType] SMALLINT NOT NULL,
@@ -65,6 +65,7 @@ CREATE TABLE [Lists] ([DisplayName] TEXT(255), [TableName] TEXT(255));
 CREATE TABLE [AllStocks] ([Symbol] TEXT(20) COLLATE NOCASE, [Country] TEXT(10), [Exchange] TEXT(50), [Type] SMALLINT, [Name] TEXT(100), [NVIndustry] TEXT(255), [TradeSession] SMALLINT);
 
 INSERT INTO [Stocks] ([Symbol], [Country], [Exchange], [SymbolType], [Name]) VALUES ('ACME', 'US', 'NASDAQ', 1, 'Acme Made Industries');
+INSERT INTO [Stocks] ([Symbol], [Country], [Exchange], [SymbolType], [Name]) VALUES ('BOLT', 'US', 'NASDAQ', 1, 'Bolt Made Motors');
 INSERT INTO [AllStocks] SELECT [Symbol], [Country], [Exchange], [SymbolType], [Name], '', 0 FROM [Stocks];
 INSERT INTO [Lists] ([DisplayName], [TableName]) VALUES ('All Stocks', 'AllStocks');
 

@@ -19,23 +19,24 @@ Partial Public Class CBlockStops
         Dim aoOrders() As COrderStrategy = Nothing
         If anSig Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Return False
         ApplyStops(oDP, Nothing, Nothing, 0, Nothing, anLongScore, anShortScore, anSig, Nothing, nNumSig, aoOrders, _
-                   nStartRec, nEndRec, bUseRepeatingSignals, bAllTrades, mbMechanicalExits, True)
+                   nStartRec, nEndRec, bUseRepeatingSignals, bAllTrades, mbMechanicalExits, False, True)
         Return True
     End Function
 
     ''' <summary>
     ''' Walks the signal line from nStartRec to nEndRec: at each entry signal that the entry
     ''' settings allow, the stops (and the exit signals anExitSig, the reversing signals) give the
-    ''' exit, which is marked in anSig; the next entry is looked for from the exit bar on. Unless
-    ''' bSignalsOnly, each trade becomes an order with its trade plan and profit (CreateOrders).
-    ''' Returns the number of orders.
+    ''' exit, which is marked in anSig; the next entry is looked for from the exit bar on, unless
+    ''' bOneOrderOnly (the strategies' vote asks for the one trade of the signal at nStartRec).
+    ''' Unless bSignalsOnly, each trade becomes an order with its trade plan and profit
+    ''' (CreateOrders). Returns the number of orders.
     ''' </summary>
     Friend Function ApplyStops(ByVal oDP As CNSDPBase, ByVal anTBO() As Integer, ByVal afClose() As Single, ByVal nNumBarsPerYear As Integer, _
                                ByVal tCommissions As TypeTradeCommissions, ByVal anLongScore() As Short, ByVal anShortScore() As Short, _
                                ByRef anSig() As Integer, ByVal anExitSig() As Integer, ByVal nNumSig As Integer, _
                                ByRef aoOrders() As COrderStrategy, ByVal nStartRec As Integer, ByVal nEndRec As Integer, _
                                ByVal bUseRepeatingSignals As Boolean, ByVal bAllTrades As Boolean, ByVal bMechanicalExits As Boolean, _
-                               ByVal bSignalsOnly As Boolean) As Integer
+                               ByVal bOneOrderOnly As Boolean, Optional ByVal bSignalsOnly As Boolean = False) As Integer
         Dim colOrders As New List(Of COrderStrategy)
         Dim nCache As Integer, nRec As Integer, nEntryRec As Integer, nExitRec As Integer
         Dim bLong As Boolean, bEnter As Boolean
@@ -78,6 +79,7 @@ Partial Public Class CBlockStops
             If Not bSignalsOnly Then
                 colOrders.Add(NewOrder(oDP, bLong, nRec, nExitRec, nEndRec, tExits, fLossLevel, fProfitLevel, asStops, afStopLevels, abStopActive))
             End If
+            If bOneOrderOnly Then Exit Do
 
             ' The search goes on from the exit bar: from the bar itself when a reversal entered
             ' there, from the next bar otherwise.

@@ -15,8 +15,10 @@ Partial Public Class CStrategyManager
         ' The manager's own settings and results go by an empty ID, as VB6's empty string was
         ' (LoadStrategies' InitStrategy(Me, "") leaves it unset).
         msUniqueID = String.Empty
-        ' The manager's own voting and system-ranking blocks (its settings load and save them).
-        moVote = New CBlockVoting
+        ' The manager's own voting and system-ranking blocks (its settings load and save them). Its
+        ' voting block keeps the strategies each voted signal comes from, which the vote of the
+        ' strategies (VoteStrategiesClassic) reads to apply the strategy's stops and orders.
+        moVote = New CBlockVoting With {.SignalsSources = True}
         moRanking = New CBlockSystemRanking
     End Sub
 End Class

@@ -7,8 +7,10 @@ Imports ZenveLor
 
 ''' <summary>
 ''' The to-do list of the end of the day: the tasks of ctlEODActions (download the data, train,
-''' analyse, update the portfolio, confirm orders, update COT data) with the date each last ran.
-''' The form passes the control's requests on as its own events for the main program to carry out.
+''' analyse, update the portfolio, confirm orders, update COT data) with the date each last ran,
+''' and the profile's strategies (one edited in the strategy editor, the voting of all strategies,
+''' the strategies' reports). The form passes the requests on as its own events for the main
+''' program to carry out.
 ''' </summary>
 Public Class frmToDoList
     Inherits ZenveLor.frmBase
@@ -20,9 +22,17 @@ Public Class frmToDoList
     Public Event ConfirmOrders()
     Public Event UpdateCOT()
     Public Event RunTasks(ByVal bDownloadData As Boolean, ByVal bTrain As Boolean, ByVal bAnalyze As Boolean, ByVal bDoAll As Boolean, ByVal bUpdatePortfolio As Boolean)
+    Public Event EditStrategy(ByVal sStrategy As String)
+    Public Event EditVoting()
+    Public Event ViewReports()
 
     Friend WithEvents ctlActions As New ctlEODActions
     Friend WithEvents cmdClose As New Button
+    Friend WithEvents fraStrategies As New GroupBox
+    Friend WithEvents lstStrategies As New ListBox
+    Friend WithEvents cmdEditStrategy As New Button
+    Friend WithEvents cmdVoting As New Button
+    Friend WithEvents cmdReports As New Button
 
     Public Sub New()
         MyBase.New()
@@ -34,11 +44,26 @@ Public Class frmToDoList
         StartPosition = FormStartPosition.CenterParent
         ctlActions.Location = New Point(4, 4)
         ctlActions.Name = "ctlActions"
-        ClientSize = New Size(ctlActions.Width + 8, ctlActions.Height + 44)
+        ' The dates take the width their text needs (a four-digit year is wider than the designer's labels).
+        For Each oDate As Label In New Label() {ctlActions.lblDownloadDataDate, ctlActions.lblTrainDate, ctlActions.lblAnalyzeDate, ctlActions.lblUpdatePortfolioDate, ctlActions.lblConfirmOrdersDate, ctlActions.lblUpdateCOTDate}
+            oDate.AutoSize = True
+        Next
+        fraStrategies.Name = "fraStrategies"
+        fraStrategies.SetBounds(ctlActions.Right + 4, 4, 220, ctlActions.Height)
+        lstStrategies.Name = "lstStrategies"
+        lstStrategies.SetBounds(8, 20, 204, ctlActions.Height - 130)
+        cmdEditStrategy.Name = "cmdEditStrategy"
+        cmdVoting.Name = "cmdVoting"
+        cmdReports.Name = "cmdReports"
+        cmdEditStrategy.SetBounds(8, lstStrategies.Bottom + 8, 204, 26)
+        cmdVoting.SetBounds(8, cmdEditStrategy.Bottom + 6, 204, 26)
+        cmdReports.SetBounds(8, cmdVoting.Bottom + 6, 204, 26)
+        fraStrategies.Controls.AddRange(New Control() {lstStrategies, cmdEditStrategy, cmdVoting, cmdReports})
+        ClientSize = New Size(fraStrategies.Right + 4, ctlActions.Height + 44)
         cmdClose.Name = "cmdClose"
         cmdClose.SetBounds(ClientSize.Width - 92, ctlActions.Bottom + 8, 86, 26)
         cmdClose.DialogResult = DialogResult.Cancel
-        Controls.AddRange(New Control() {ctlActions, cmdClose})
+        Controls.AddRange(New Control() {ctlActions, fraStrategies, cmdClose})
         CancelButton = cmdClose
         Dim sIcon As String = VelnoMex.modAppUtils.AppPath & "\Bitmaps\VelmeVik.ico"
         If IO.File.Exists(sIcon) Then Icon = New Icon(sIcon)
@@ -48,7 +73,31 @@ Public Class frmToDoList
     Protected Overrides Sub TranslateForm()
         Text = TL("ToDo List")
         cmdClose.Text = TL("&Close")
+        fraStrategies.Text = TL("Strategies")
+        cmdEditStrategy.Text = TL("&Edit Strategy...")
+        cmdVoting.Text = TL("All Strategy &Voting...")
+        cmdReports.Text = TL("Re&ports...")
         ctlActions.Translate()
+    End Sub
+
+    ''' <summary>The profile's strategies, the first selected.</summary>
+    Public Sub SetStrategies(ByVal asStrategies() As String)
+        lstStrategies.Items.Clear()
+        If Not asStrategies Is Nothing Then lstStrategies.Items.AddRange(asStrategies)
+        If lstStrategies.Items.Count > 0 Then lstStrategies.SelectedIndex = 0
+        cmdEditStrategy.Enabled = lstStrategies.Items.Count > 0
+    End Sub
+
+    Private Sub cmdEditStrategy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdEditStrategy.Click, lstStrategies.DoubleClick
+        If lstStrategies.SelectedIndex >= 0 Then RaiseEvent EditStrategy(CStr(lstStrategies.SelectedItem))
+    End Sub
+
+    Private Sub cmdVoting_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdVoting.Click
+        RaiseEvent EditVoting()
+    End Sub
+
+    Private Sub cmdReports_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdReports.Click
+        RaiseEvent ViewReports()
     End Sub
 
     ''' <summary>The dates the tasks last ran, and which of them apply (see ctlEODActions.Initialize).</summary>

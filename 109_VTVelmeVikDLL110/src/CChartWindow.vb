@@ -8,7 +8,8 @@ Imports CyraLia
 ''' <summary>
 ''' A chart in one of the program's windows: the window's GDI+ surface (103's CGDIPlus, put on
 ''' the window when its handle is made) with the chart (089's CChart) on it, bound to a symbol's
-''' data object from the data server. The window's events (size, paint, mouse, wheel, keys) come
+''' data object from the data server and to its analysis (whose strategies' signals the chart
+''' draws). The window's events (size, paint, mouse, wheel, keys) come
 ''' here by the window's id.
 ''' </summary>
 Friend Class CChartWindow
@@ -18,6 +19,7 @@ Friend Class CChartWindow
     Private moSurface As CGDIPlus
     Private ReadOnly moChart As New CChart
     Private moRTData As CRTData
+    Private moAnalyze As CAnalyze
     Private mtSymbol As tSymbol
     Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
     Private mnCompression As Short = 1
@@ -81,8 +83,15 @@ Friend Class CChartWindow
             moRTData = modMain.goDataServer.GetReferenceVTEx(.sSymbol, If(Len(.sDisplaySymbol) > 0, .sDisplaySymbol, .sSymbol), .sName, .sCountry, .sExchange, .sGroup, .nSymbolType, sDataSource, sDataPath, True, True, moChart, Nothing)
         End With
         If Not moRTData Is Nothing Then moRTData.RequestAllMissingData(False, 0, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
-        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), Nothing, tSymbol, tSymbol, nPeriodicity, nCompression)
+        Dim oOldAnalyze As CAnalyze = moAnalyze
+        moAnalyze = modMain.goAnalyzeServer.GetReference(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, Nothing)
+        ' The symbol's analysis runs for the chart (a charted symbol before the others): its signals are drawn.
+        If Not moAnalyze Is Nothing AndAlso Not moAnalyze Is oOldAnalyze Then goOTProcessCallback.QueueAnalysis(moAnalyze, nPeriodicity, nCompression)
+        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalyze, tSymbol, tSymbol, nPeriodicity, nCompression)
+        ' The template's look (the signals' row among its visible parts) holds from the chart's first drawing.
+        moChart.ApplyTemplate(False, False, CChartTemplate.enuTemplateUpdate.enuMainGraph)
         If Not oOld Is Nothing AndAlso Not oOld Is moRTData Then modMain.goDataServer.FreeReference(oOld, moChart)
+        If Not oOldAnalyze Is Nothing Then modMain.goAnalyzeServer.FreeReference(oOldAnalyze, Nothing)
         Window.Refresh()
         Render()
     End Sub
@@ -92,7 +101,7 @@ Friend Class CChartWindow
         If moRTData Is Nothing Then Exit Sub
         Dim oDP As IOTDP = moRTData.DPObject(mnPeriodicity, mnCompression)
         If oDP Is Nothing Then Exit Sub
-        moChart.Initialize(moRTData, oDP, Nothing, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
+        moChart.Initialize(moRTData, oDP, moAnalyze, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
         Render()
     End Sub
 
@@ -167,6 +176,8 @@ Friend Class CChartWindow
     Friend Sub Close()
         If Not moRTData Is Nothing Then modMain.goDataServer.FreeReference(moRTData, moChart)
         moRTData = Nothing
+        If Not moAnalyze Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalyze, Nothing)
+        moAnalyze = Nothing
         If Not moSurface Is Nothing Then moSurface.Terminate()
         moSurface = Nothing
     End Sub

@@ -53,6 +53,7 @@ Friend Class CFocusList
             oGrid.Columns.Add(sColumn, TL(sColumn))
             oGrid.Columns(sColumn).Width = CInt(goProfileIni.LoadData("ColumnWidths", sColumn, "80"))
         Next
+        Dim colStrategies As Dictionary(Of String, Dictionary(Of String, Integer)) = StrategyColumns(oGrid)
         Dim sGroup As String = CType(goWorld, CWorld).SelectedGroup
         Dim atSymbols() As tSymbol = Nothing
         goWorld.GetAllSymbols(atSymbols)
@@ -64,10 +65,28 @@ Friend Class CFocusList
             For Each sColumn As String In colColumns
                 aoValues.Add(Value(sColumn, tSymbol, oDP))
             Next
+            For Each colSignals As Dictionary(Of String, Integer) In colStrategies.Values
+                aoValues.Add(If(colSignals.ContainsKey(tSymbol.sSymbol), MaskSignalName(colSignals(tSymbol.sSymbol)), String.Empty))
+            Next
             If Not oData Is Nothing Then modMain.goDataServer.FreeReference(oData, Nothing)
             oGrid.Rows.Add(aoValues.ToArray())
         Next
     End Sub
+
+    ''' <summary>
+    ''' A column a strategy of the profile, headed by its name: the symbols' last signals in the main
+    ''' timeframe, as the analysis left them in the strategy's focus list table.
+    ''' </summary>
+    Private Shared Function StrategyColumns(ByVal oGrid As DataGridView) As Dictionary(Of String, Dictionary(Of String, Integer))
+        Dim colStrategies As New Dictionary(Of String, Dictionary(Of String, Integer))
+        Dim asStrategies() As String = Nothing
+        goVote.GetStrategyNames(asStrategies)
+        For Each sStrategy As String In If(asStrategies, New String() {})
+            oGrid.Columns.Add("Strategy_" & sStrategy, sStrategy)
+            colStrategies(sStrategy) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        Next
+        Return colStrategies
+    End Function
 
     ''' <summary>A column's value for the symbol: its own fields, or its last daily bar's.</summary>
     Private Shared Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object

@@ -320,7 +320,7 @@ Partial Public Class CVTLaunch
         Dim atSymbols() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
             If bGroupComponents OrElse atSymbols(nIndex).nSymbolType <> enuSymbolType.enuSymbolTypeGroup Then
-                moMain.QueueSymbol(atSymbols(nIndex), goGlobals.MainPeriodicity, goGlobals.MainCompression, nCommand)
+                moMain.QueueSymbol(atSymbols(nIndex), goGlobals.MainPeriodicity, goGlobals.MainCompression, nCommand, nTrainingPass)
             End If
         Next
     End Sub
@@ -537,8 +537,9 @@ Partial Public Class CVTLaunch
         Next
     End Sub
 
-    ''' <summary>The symbol's row changed: its charts are drawn again.</summary>
+    ''' <summary>The symbol's row changed (its analysis ran): the focus list shows it anew and its charts are drawn again.</summary>
     Public Sub frmFocusListRefreshRow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) Implements IOTProcessCallback.frmFocusListRefreshRow
+        If Not moMain Is Nothing Then moMain.RefreshFocusList()
         ChartBookReload(False, sSymbol)
     End Sub
 

@@ -406,10 +406,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ' The strategy manager's window (the voting engine's).
-        CType(goVote, VTVotingEngine110.CStrategyManager).EditSettings(goProfile.Name, String.Empty, Nothing)
-        goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
-        goWorld.UpdatePlots()
+        ' The To Do list with the profile's strategies (CVTMain.ToDoList.vb).
+        ShowToDoList()
     End Sub
 
     Public Sub mnuEditEliteTraderClick() Implements IVTMDIMain.mnuEditEliteTraderClick

@@ -39,6 +39,7 @@ Partial Public Class CVTMain
         Friend nPeriodicity As enuPeriodicity
         Friend nCompression As Short
         Friend nCommand As enuSymbolCommand
+        Friend nPass As enuNeuralNetworkPass = enuNeuralNetworkPass.enuAnalyze
     End Class
 
     Friend Sub New(ByVal oLaunch As CVTLaunch, ByVal oUI As IVTMDIMainUI)
@@ -537,8 +538,8 @@ Partial Public Class CVTMain
         moUI.tmrProcessCmdsEnabled = True
     End Sub
 
-    Friend Sub QueueSymbol(ByVal tSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nCommand As enuSymbolCommand)
-        mcolSymbolCommands.Enqueue(New CSymbolCommand With {.tSymbol = tSymbol, .nPeriodicity = nPeriodicity, .nCompression = nCompression, .nCommand = nCommand})
+    Friend Sub QueueSymbol(ByVal tSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nCommand As enuSymbolCommand, Optional ByVal nPass As enuNeuralNetworkPass = enuNeuralNetworkPass.enuAnalyze)
+        mcolSymbolCommands.Enqueue(New CSymbolCommand With {.tSymbol = tSymbol, .nPeriodicity = nPeriodicity, .nCompression = nCompression, .nCommand = nCommand, .nPass = nPass})
         moUI.tmrProcessSymbolEnabled = True
     End Sub
 
@@ -574,7 +575,10 @@ Partial Public Class CVTMain
                 If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then
                     Dim oAnalysis As CAnalyze = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                     If Not oAnalysis Is Nothing Then
-                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, enuNeuralNetworkPass.enuAnalyze, False)
+                        ' The stored bars of a symbol no chart shows are loaded first, as a chart loads them.
+                        Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+                        If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, False) : modMain.goDataServer.FreeReference(oData, Nothing)
+                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
                         modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
                     End If
                 End If
@@ -606,7 +610,9 @@ Partial Public Class CVTMain
                     mnuEditDataSettingsClick()
                 Case enuCommandId.enuMDI_ViewBrokerageSettings
                     mnuEditBrokerSettingsClick()
-                Case enuCommandId.enuProfile_EditStrategy, enuCommandId.enuViewTODOList, enuCommandId.enuContinueTODOList
+                Case enuCommandId.enuProfile_EditStrategy
+                    EditStrategy(CStr(vtData))
+                Case enuCommandId.enuViewTODOList, enuCommandId.enuContinueTODOList
                     mnuEditToDoListClick()
                 Case enuCommandId.enuViewPatternSettings
                     mnuEditPatternsClick()

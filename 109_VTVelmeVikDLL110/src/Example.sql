@@ -1,6 +1,7 @@
 -- The example profile PROFILES\Default.vtp (made from Profile.sql, then this): a stocks profile
--- whose market date is fixed at the end of its made data (2023-12-29), with the made symbol ACME
--- of Data\ACME.csv (made daily bars of 2023, read by the text-file loader) in the group Made. It is
+-- whose market date is fixed at the end of its made data (2023-12-29), with the made symbols ACME
+-- and BOLT of Data\ACME.csv and Data\BOLT.csv (made daily bars of 2023, read by the text-file
+-- loader) in the group Made. It is
 -- an end-of-day profile: its charts load the stored daily bars, with no live feed to wait for. Each
 -- bar carries the time of its session's open (09:30 New York), the time of the program's daily bars.
 -- Its one strategy, Example (Strategies\Example.ots, made from ExampleStrategy.sql), is enabled,
@@ -17,5 +18,6 @@ INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Strategies
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Analysis', 'EnableDataForReports', 1, -1);
 
 INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath]) VALUES ('ACME', 'US', 'NASDAQ', 'NASDAQ', 1, 'Acme Made Industries', 'Made', 0, 'CSV', 'Data\ACME.csv');
+INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath]) VALUES ('BOLT', 'US', 'NASDAQ', 'NASDAQ', 1, 'Bolt Made Motors', 'Made', 0, 'CSV', 'Data\BOLT.csv');
 
 COMMIT;

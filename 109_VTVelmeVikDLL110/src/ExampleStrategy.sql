@@ -1,9 +1,11 @@
 -- Strategies\Example.ots, the example profile's strategy (Example.sql enables it), as the strategy
 -- editor saves one: a Jet database (the Jet stand-in's SQLite file) holding the block tree
 -- (_VotingTree: the Orders block, which makes the trades, over the voting block Voter over the
--- systems block Systems) and each block's tables. The systems block lists the parabolic SAR
--- alone, on and forced, its parameters not optimized; when the strategy loads, the block adds the
--- other installed systems (off) and the SAR's parameters with their default values. The other
+-- systems block Systems) and each block's tables. Voter is the classic voting block (a voting block
+-- with its advisor filter), the voting block the strategy editor asks for between systems and
+-- orders. The systems block lists the parabolic SAR alone, on and forced, its parameters not
+-- optimized; when the strategy loads, the block adds the other installed systems (off) and the
+-- SAR's parameters with their default values. The other
 -- blocks' tables and settings are their defaults, made on the first load (the Orders block's
 -- stops: the fixed loss and eights stops on).
 BEGIN;
@@ -15,7 +17,7 @@ INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Sta
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Orders', 'ProgID', 4, 'VTVotingEngine110.CBlockStops');
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataLong]) VALUES ('Orders', 'NumConnections', 3, 1);
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Orders', 'Link_0', 4, 'Voter');
-INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Voter', 'ProgID', 4, 'VTVotingEngine110.CBlockVoting');
+INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Voter', 'ProgID', 4, 'VTVotingEngine110.CBlockClassicOTVoting');
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataLong]) VALUES ('Voter', 'NumConnections', 3, 1);
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Voter', 'Link_0', 4, 'Systems');
 INSERT INTO [_VotingTree] ([Section], [Item], [Type], [DataString]) VALUES ('Systems', 'ProgID', 4, 'VTVotingEngine110.CBlockSystemTesting');

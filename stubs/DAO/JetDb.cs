@@ -160,7 +160,7 @@ namespace JetSqlite
             try
             {
                 if (create) db.EnsureQueryTable();
-                else db.Scalar("SELECT count(*) FROM sqlite_master");
+                else foreach (object[] t in db.Rows("SELECT name FROM sqlite_master WHERE type = 'table' AND sql LIKE '%BIT%'")) db.YesNo((string)t[0]);
             }
             catch (SqliteException ex)
             {
@@ -300,6 +300,7 @@ namespace JetSqlite
                     cols.Add(new ColModel { Name = rd.GetName(i), Decl = string.IsNullOrEmpty(rd.GetDataTypeName(i)) ? "DOUBLE" : rd.GetDataTypeName(i) });
             string target = (alias == null ? "" : "[" + alias + "].") + JetSql.Quote(plan.IntoTable);
             Run("CREATE TABLE " + target + " (" + string.Join(", ", cols.Select(ColSql)) + ")");
+            if (alias == null) YesNo(plan.IntoTable);
             return Run("INSERT INTO " + target + " " + sql, args);
         }
 
@@ -471,6 +472,30 @@ namespace JetSqlite
                 Run("CREATE TRIGGER " + JetSql.Quote(m.Name + "~" + c.Name + "~counter") + " AFTER INSERT ON " + JetSql.Quote(m.Name) +
                     " FOR EACH ROW WHEN NEW." + JetSql.Quote(c.Name) + " IS NULL BEGIN UPDATE " + JetSql.Quote(m.Name) + " SET " + JetSql.Quote(c.Name) +
                     " = (SELECT IFNULL(MAX(" + JetSql.Quote(c.Name) + "), 0) + 1 FROM " + JetSql.Quote(m.Name) + ") WHERE rowid = NEW.rowid; END");
+            YesNo(m.Name);
+        }
+
+        /// <summary>
+        /// Jet keeps every Yes/No value that is not No as -1 (Yes), whatever number is written (an
+        /// INSERT's literal 1 included), so that it compares equal to True: the table's Yes/No columns
+        /// get this connection's triggers that store such a value as -1.
+        /// </summary>
+        void YesNo(string table)
+        {
+            foreach (object[] t in Rows("SELECT name FROM sqlite_temp_master WHERE type = 'trigger' AND tbl_name = ? AND name LIKE '%~yesno'", table))
+                Run("DROP TRIGGER temp." + JetSql.Quote((string)t[0]));
+            foreach (object[] c in Rows("PRAGMA table_info(" + JetSql.Quote(table) + ")"))
+            {
+                if (!"BIT".Equals(Convert.ToString(c[2]), StringComparison.OrdinalIgnoreCase)) continue;
+                string col = JetSql.Quote((string)c[1]);
+                foreach (string ev in new[] { "INSERT", "UPDATE OF " + col })
+                {
+                    string name = JetSql.Quote(table + "~" + c[1] + "~" + ev.Substring(0, 6) + "~yesno");
+                    Run("DROP TRIGGER IF EXISTS temp." + name);
+                    Run("CREATE TEMP TRIGGER " + name + " AFTER " + ev + " ON main." + JetSql.Quote(table) +
+                        " FOR EACH ROW WHEN NEW." + col + " NOT IN (0, -1) BEGIN UPDATE " + JetSql.Quote(table) + " SET " + col + " = -1 WHERE rowid = NEW.rowid; END");
+                }
+            }
         }
 
         void CreateIndex(string table, IndexModel ix)
@@ -508,6 +533,7 @@ namespace JetSqlite
                         " FOR EACH ROW WHEN NEW." + JetSql.Quote(c.Name) + " IS NULL BEGIN UPDATE " + JetSql.Quote(name) + " SET " + JetSql.Quote(c.Name) +
                         " = (SELECT IFNULL(MAX(" + JetSql.Quote(c.Name) + "), 0) + 1 FROM " + JetSql.Quote(name) + ") WHERE rowid = NEW.rowid; END");
                 Run("RELEASE [jet~rebuild]");
+                YesNo(name);
             }
             catch
             {
@@ -524,6 +550,7 @@ namespace JetSqlite
             if (c.Counter) { TableModel m = Model(table); m.Cols.Add(c); Rebuild(m); return; }
             var add = new ColModel { Name = c.Name, Decl = c.Decl, Default = c.Default, NotNull = c.NotNull && c.Default != null };
             Run("ALTER TABLE " + JetSql.Quote(table) + " ADD COLUMN " + ColSql(add));
+            YesNo(table);
         }
 
         /// <summary>Renames a table, with its indexes (whose stored names begin with the table's).</summary>

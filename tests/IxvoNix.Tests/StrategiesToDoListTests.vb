@@ -1,0 +1,135 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+
+''' <summary>
+''' Edit > Strategies (mdiMain's To Do list command): the To Do list runs the analysis of the example
+''' profile's symbols, ACME and BOLT, with its strategy Example, and opens the strategy in the
+''' strategy editor.
+''' </summary>
+Public Class StrategiesToDoListTests
+
+    ''' <summary>The example profile opened anew, with its strategy as the build lays it out.</summary>
+    Private Shared Sub OpenExample()
+        Program.Main()
+        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        Converted().mnuFileOpenProfileClick("Default")
+    End Sub
+
+    ''' <summary>
+    ''' While oRun runs, each window the program shows (modal, one in another) gets the action of its
+    ''' name, once, from its own message loop.
+    ''' </summary>
+    Private Shared moError As Exception
+
+    Private Shared Sub WithWindows(ByVal colActions As Dictionary(Of String, Action(Of Form)), ByVal oRun As Action)
+        Dim colDone As New HashSet(Of Form)
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In OpenForms(Of Form)()
+                                        If oForm.Visible AndAlso colActions.ContainsKey(oForm.GetType().Name) AndAlso colDone.Add(oForm) Then
+                                            Dim oShown As Form = oForm
+                                            oShown.BeginInvoke(New Action(Sub()
+                                                                              Try
+                                                                                  colActions(oShown.GetType().Name)(oShown)
+                                                                              Catch ex As Exception
+                                                                                  moError = ex
+                                                                                  oShown.Close()
+                                                                              End Try
+                                                                          End Sub))
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+        moError = Nothing
+        oRun()
+        oTimer.Dispose()
+        Assert.Null(moError)
+    End Sub
+
+    Private Shared Sub Raise(ByVal oControl As Control, ByVal sEvent As String)
+        GetType(Control).GetMethod("On" & sEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub RunAnalysisNowShowsTheSignalsOfEverySymbol()
+        OpenExample()
+        Dim sDate As String = Nothing
+        ChooseWithDialog(Of CyraLia.frmToDoList)(Item("mnuEditToDoList"),
+                                                 Sub(oForm)
+                                                     CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
+                                                     sDate = Ctl(oForm, "lblAnalyzeDate").Text
+                                                 End Sub)
+        goOTProcessCallback.ProcessCommands(False, True)
+        Assert.Equal(goGlobals.OT_Now().ToShortDateString, sDate)
+        ' Each symbol has its row of the strategy's daily signals and back-test in the focus list's table...
+        Dim colTrades As New Dictionary(Of String, Integer)
+        Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol], [BTNT] FROM [FocusList_Example_2_1]")
+        Do While Not rs.EOF
+            colTrades(CStr(rs.Fields("Symbol").Value)) = CInt(If(IsDBNull(rs.Fields("BTNT").Value), 0, rs.Fields("BTNT").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        Assert.True(colTrades.ContainsKey("ACME") AndAlso colTrades("ACME") > 0 AndAlso colTrades.ContainsKey("BOLT") AndAlso colTrades("BOLT") > 0, ErrorLog())
+        ' ...which the focus list shows in the strategy's column...
+        Dim oGrid As DataGridView = CType(Ctl(Program.Main(), "FocusList"), DataGridView)
+        Assert.True(oGrid.Rows.Cast(Of DataGridViewRow)().All(Function(r) Len(CStr(r.Cells("Strategy_Example").Value)) > 0))
+        ' ...and the chart of ACME draws the strategies' voted signals of its analysis.
+        Dim oAnalyze As VTProcess110.CAnalyze = VTProcess110.modMain.goAnalyzeServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+        Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing, anAlign() As Short = Nothing, anWant() As Short = Nothing
+        Assert.True(oAnalyze.SignalsPC(goVote.BestStrategy, enuPeriodicity.enuPeriodDaily, 1).VotedSignals(enuPeriodicity.enuPeriodDaily, 1, anSig, anRec, anAlign, anWant) > 0)
+        VTProcess110.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+        Assert.Equal("", LoggedErrors())
+    End Sub
+
+    ''' <summary>
+    ''' Edit Strategy: the example strategy opens in the strategy editor, a second system enabled in
+    ''' its systems block is saved with it (Yes/No values as Jet keeps them), and the editor shows it
+    ''' when the strategy is opened again.
+    ''' </summary>
+    <Fact>
+    Public Sub EditStrategySavesTheChangedBlock()
+        OpenExample()
+        Dim colActions As New Dictionary(Of String, Action(Of Form))
+        colActions("frmToDoList") = Sub(oForm)
+                                        CType(Ctl(oForm, "cmdEditStrategy"), Button).PerformClick()
+                                        oForm.Close()
+                                    End Sub
+        colActions("frmStrategyMain") = Sub(oEditor)
+                                            Raise(oEditor.Controls.Find("Systems", True)(0).Controls.Find("lblDescription", True)(0), "DoubleClick")
+                                            CType(Ctl(oEditor, "cmdOK"), Button).PerformClick()
+                                        End Sub
+        colActions("frmBlockSystemTesting") = Sub(oDialog)
+                                                  ' The system BOLC selected in the list, then Enable ticked.
+                                                  Dim oSystems As Object = Ctl(oDialog, "tdbSystems")
+                                                  For Each oRow As DataGridViewRow In CType(oSystems, DataGridView).Rows
+                                                      If CStr(oRow.Cells(0).Value) = "BOLC" Then oSystems.Row = oRow.Index
+                                                  Next
+                                                  Raise(Ctl(oDialog, "chkEnable"), "Click")
+                                                  oDialog.AcceptButton.PerformClick()
+                                              End Sub
+        WithWindows(colActions, Sub() Item("mnuEditToDoList").PerformClick())
+        Dim oStrategy As DAO.Database = modUtility.goDBEngine().OpenDatabase(Path.Combine(msDir, "Strategies", "Example.ots"))
+        Dim rs As DAO.Recordset = oStrategy.OpenRecordset("SELECT [Name] FROM [Systems_Systems] WHERE [Enabled] = True ORDER BY [Name]")
+        Dim asEnabled As New List(Of String)
+        Do While Not rs.EOF
+            asEnabled.Add(CStr(rs.Fields("Name").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        oStrategy.Close()
+        Assert.Equal({"BOLC", "SAR"}, asEnabled.ToArray())
+
+        Dim sShown As String = Nothing
+        colActions("frmStrategyMain") = Sub(oEditor)
+                                            sShown = oEditor.Controls.Find("Systems", True)(0).Controls.Find("lblDescription", True)(0).Text
+                                            CType(Ctl(oEditor, "cmdCancel"), Button).PerformClick()
+                                        End Sub
+        WithWindows(colActions, Sub() Item("mnuEditToDoList").PerformClick())
+        Assert.Equal("2 Systems", Trim(sShown).TrimEnd(ControlChars.Cr, ControlChars.Lf))
+        Assert.Equal("", LoggedErrors())
+    End Sub
+End Class
