@@ -115,7 +115,7 @@ Partial Public Class CProfile
         End Try
     End Sub
 
-    Private Sub SavePeriods()
+    Public Sub SavePeriods()
         ' Every row is removed first, so after the loop the table holds exactly the periods in
         ' goVote, in list order. The per-period voting and good-system columns are always written
         ' as 0.

@@ -187,6 +187,8 @@ Partial Public Class CVTLaunch
         Dim sBadPlugin As String = moVotingEngineLib.WaitInitVotingEngine()
         If Len(sBadPlugin) > 0 Then Log("Plug-in not loaded: {0}", sBadPlugin)
         moIDE.InitCompileGlobals()
+        ' The transformation the user chose (its measurements are plug-ins, loaded by now).
+        modMain.goTransform.LoadTransform()
 
         ' The brokerage engine: the paper accounts and the trade plans.
         StartBrokerage()

@@ -415,12 +415,25 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
-        ' The profile's timeframes: the voting engine's list edited, the data server loads them.
+        ' The profile's timeframes: the voting engine's list edited and kept in the profile (its
+        ' PeriodSettings; a timeframe already there keeps its settings), the data server loads them.
         Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
         CType(moLaunch.moSignalWatch, IOTSignalWatch).GetProfileTimeframes(goProfile.Name, anPeriodicity, anCompression, abAnalysis)
         Dim oForm As New CyraLia.frmTimeframes
         oForm.Initialize(anPeriodicity, anCompression, abAnalysis)
         If ShowDialogForm(oForm) = DialogResult.OK Then
+            Dim colPeriods As New List(Of CPeriod)
+            For nIndex As Integer = 0 To goVote.NumPeriods - 1 : colPeriods.Add(goVote.Period(nIndex)) : Next
+            oForm.GetTimeframes(anPeriodicity, anCompression, abAnalysis)
+            goVote.ClearPeriods()
+            For nIndex As Integer = 0 To anPeriodicity.Length - 1
+                Dim nPeriodicity As enuPeriodicity = anPeriodicity(nIndex), nCompression As Short = CShort(anCompression(nIndex))
+                Dim oPeriod As CPeriod = colPeriods.FirstOrDefault(Function(p) p.Periodicity = nPeriodicity AndAlso p.Compression = nCompression)
+                If oPeriod Is Nothing Then oPeriod = New CPeriod(nPeriodicity, nCompression, nPeriodicity, nCompression, "")
+                oPeriod.Analyze = abAnalysis(nIndex)
+                goVote.AddPeriod(oPeriod)
+            Next
+            goProfile.SavePeriods()
             goProfile.LoadPeriods(True)
             moLaunch.LoadTimeframes()
         End If
@@ -649,8 +662,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
-        ' The transform (the charts' symbols laid out by their analysis) is redone.
-        goWorld.Transform()
+        ' The transform's settings (089's window over goTransform); the symbols are laid out anew by them.
+        If ShowDialogForm(New CyraLia.frmEditTransform) = DialogResult.OK Then goWorld.Transform()
     End Sub
 
     Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
