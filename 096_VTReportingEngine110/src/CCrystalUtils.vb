@@ -49,10 +49,10 @@ Friend Class CCrystalUtils
 
     oAssembly = System.Reflection.Assembly.GetExecutingAssembly
 
-    sAssemblyName = My.Application.Info.AssemblyName
+    ' The schemas are this library's resources, named by its own name (not the program's, which
+    ' My.Application gives), a dot, then sSchemaName: "VTReportingEngine110.R.xsd" for "R.xsd".
+    sAssemblyName = oAssembly.GetName().Name
 
-    ' The resource name must be the assembly name, a dot, then sSchemaName. For example, assembly
-    ' "App" and schema "R.xsd" give "App.R.xsd".
     oStream = oAssembly.GetManifestResourceStream(sAssemblyName & "." & _
                                                   sSchemaName)
     oDataset.ReadXmlSchema(oStream)

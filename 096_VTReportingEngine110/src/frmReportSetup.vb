@@ -273,6 +273,8 @@ Public Class frmReportSetup
             ' cmbStrategy.
             SetupSymbolsList(masStrategyNames(0))
             mbInitialized = True
+            ' The open tab's first report is selected, as a change of tab selects it.
+            SetupTabs()
 
             goMouse.Done()
 

@@ -85,8 +85,6 @@ Friend Class CChartWindow
         If Not moRTData Is Nothing Then moRTData.RequestAllMissingData(False, 0, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
         Dim oOldAnalyze As CAnalyze = moAnalyze
         moAnalyze = modMain.goAnalyzeServer.GetReference(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, Nothing)
-        ' The symbol's analysis runs for the chart (a charted symbol before the others): its signals are drawn.
-        If Not moAnalyze Is Nothing AndAlso Not moAnalyze Is oOldAnalyze Then goOTProcessCallback.QueueAnalysis(moAnalyze, nPeriodicity, nCompression)
         moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalyze, tSymbol, tSymbol, nPeriodicity, nCompression)
         ' The template's look (the signals' row among its visible parts) holds from the chart's first drawing.
         moChart.ApplyTemplate(False, False, CChartTemplate.enuTemplateUpdate.enuMainGraph)

@@ -656,7 +656,7 @@ Partial Public Class CVTLaunch
 
     ''' <summary>Another profile opens: the charts close, the world and the data server take the profile.</summary>
     Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        If Not moMain Is Nothing Then moMain.CloseAllCharts()
+        If Not moMain Is Nothing Then moMain.CloseAllCharts() : moMain.ReleaseAnalyses()
         OpenProfile(sProfilePath)
         LoadTimeframes()
         LoadAlerts()

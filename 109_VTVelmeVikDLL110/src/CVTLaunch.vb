@@ -189,6 +189,10 @@ Partial Public Class CVTLaunch
         moIDE.InitCompileGlobals()
         ' The transformation the user chose (its measurements are plug-ins, loaded by now).
         modMain.goTransform.LoadTransform()
+        ' The scripts the IDE compiles or deletes join or leave the voting engine's lists (the charts'
+        ' indicators, the systems) and the chart templates.
+        moIDE.AddVBAScriptNotification(moVotingEngineLib)
+        moIDE.AddVBAScriptNotification(moChartTemplateMgr)
 
         ' The brokerage engine: the paper accounts and the trade plans.
         StartBrokerage()
@@ -225,7 +229,10 @@ Partial Public Class CVTLaunch
         modMain.goUserInterface.LoadUserPreferences()
         ' The profile's results database (Results\name.otr), which the strategies keep their results in.
         goGlobals.Utility.InitializeResults(goProfile.Name)
+        ' The profile's strategies hear of the scripts the IDE compiles or deletes (those before no more).
+        If Not goVote Is Nothing Then moIDE.RemoveVBAScriptNotification(CType(goVote, IOTVBAScriptNotify))
         goVote = New VTVotingEngine110.CStrategyManager
+        moIDE.AddVBAScriptNotification(CType(goVote, IOTVBAScriptNotify))
         goProfile.LoadPeriods(True)
         goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
         ' The profile's market date (a fixed one for a replayed or made market) is the program's

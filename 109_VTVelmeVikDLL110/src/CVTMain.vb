@@ -31,6 +31,8 @@ Partial Public Class CVTMain
     Private ReadOnly mcolCommands As New Queue(Of KeyValuePair(Of enuCommandId, Object))
     ''' <summary>The symbols queued for processing (download, analysis), run by the symbol timer.</summary>
     Private ReadOnly mcolSymbolCommands As New Queue(Of CSymbolCommand)
+    ''' <summary>The symbols' analyses that ran, kept (their signals) for the charts of the symbols until another profile opens.</summary>
+    Private ReadOnly mcolAnalyses As New Dictionary(Of String, CAnalyze)(StringComparer.OrdinalIgnoreCase)
     Private mdLastEODUpdate As Date
 
     ''' <summary>A symbol the process layer queued, and what to do with it.</summary>
@@ -553,6 +555,13 @@ Partial Public Class CVTMain
         mcolSymbolCommands.Clear()
     End Sub
 
+    Friend Sub ReleaseAnalyses()
+        For Each oAnalysis As CAnalyze In mcolAnalyses.Values
+            modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+        Next
+        mcolAnalyses.Clear()
+    End Sub
+
     ''' <summary>
     ''' A queued symbol: its data downloaded (forced or when missing) and reloaded; charted
     ''' symbols only when asked so; its analysis run (the strategies, with the back-test when forced);
@@ -579,7 +588,7 @@ Partial Public Class CVTMain
                         Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                         If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, False) : modMain.goDataServer.FreeReference(oData, Nothing)
                         oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
-                        modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+                        If mcolAnalyses.ContainsKey(.sSymbol) Then modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing) Else mcolAnalyses(.sSymbol) = oAnalysis
                     End If
                 End If
                 For Each oWindow As CChartWindow In oCharts

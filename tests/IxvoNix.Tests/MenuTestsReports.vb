@@ -52,7 +52,7 @@ Public Class MenuTestsReports
         GetType(VTVelmeVikDLL110.CVTMain).GetMethod("CloseChart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Converted(), New Object() {oWindow})
         ' The strategy's orders, which the reports read, are saved (a row a symbol).
         Dim oResults As DAO.Database = modUtility.goDBEngine().OpenDatabase(Path.Combine(msDir, "Results", "Default.otr"))
-        Assert.Equal(1, oResults.OpenRecordset("SELECT * FROM [Orders_Example]").RecordCount)
+        Assert.Equal(1, oResults.OpenRecordset("SELECT [Orders_Example].[SymbolIndex] FROM [Orders_Example], [SymbolInfo] WHERE [Orders_Example].[SymbolIndex] = [SymbolInfo].[SymbolIndex] AND [SymbolInfo].[Symbol] = 'ACME'").RecordCount)
         oResults.Close()
 
         Dim sStrategy As String = Nothing, sParameters As String = Nothing

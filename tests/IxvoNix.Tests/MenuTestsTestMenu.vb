@@ -114,7 +114,7 @@ Public Class MenuTestsTestMenu
         oCreate.PerformClick()
         oCreate.Owner.Hide()
         Assert.StartsWith(tSymbol.sSymbol & ",", File.ReadAllText(Path.Combine(sBooks, tSymbol.sGroup, "Charts.txt")))
-        Assert.Equal(nCharts + 1, OpenForms(Of IxvoNix.frmDirectX)().Count)
+        Assert.Equal(nCharts + atSymbols.Count(Function(t) t.sGroup = tSymbol.sGroup), OpenForms(Of IxvoNix.frmDirectX)().Count)
         ' Positions: a page of the open positions' symbols (none are open).
         PopupItem(oMain, "mnuPopupPositionsCreateChartBook").PerformClick()
         Assert.True(Directory.Exists(Path.Combine(sBooks, "Positions")))

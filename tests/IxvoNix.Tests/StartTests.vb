@@ -15,9 +15,9 @@ Public Class StartTests
         Assert.NotNull(modUtilityMain.goBrokerManager)
         Assert.NotNull(modUtilityMain.goVote)
         Assert.NotNull(VTProcess110.modMain.goDataServer)
-        ' The example profile (PROFILES\Default.vtp) is open, with its made symbol.
+        ' The example profile (PROFILES\Default.vtp) is open, with its made symbols.
         Assert.Equal("Default", modUtilityMain.goProfile.Name)
-        Assert.Equal(New String() {"ACME"}, masStartSymbols)
+        Assert.Equal(New String() {"ACME", "BOLT"}, masStartSymbols)
     End Sub
 
     <Fact>

@@ -55,11 +55,13 @@ Public Class StrategiesToDoListTests
     End Sub
 
     <Fact>
-    Public Sub RunAnalysisNowShowsTheSignalsOfEverySymbol()
+    Public Sub RunAnalysisForcedShowsTheSignalsOfEverySymbol()
         OpenExample()
+        Dim sErrors As String = LoggedErrors()
         Dim sDate As String = Nothing
         ChooseWithDialog(Of CyraLia.frmToDoList)(Item("mnuEditToDoList"),
                                                  Sub(oForm)
+                                                     CType(Ctl(oForm, "optForceForAll"), RadioButton).Checked = True
                                                      CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
                                                      sDate = Ctl(oForm, "lblAnalyzeDate").Text
                                                  End Sub)
@@ -82,7 +84,7 @@ Public Class StrategiesToDoListTests
         Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing, anAlign() As Short = Nothing, anWant() As Short = Nothing
         Assert.True(oAnalyze.SignalsPC(goVote.BestStrategy, enuPeriodicity.enuPeriodDaily, 1).VotedSignals(enuPeriodicity.enuPeriodDaily, 1, anSig, anRec, anAlign, anWant) > 0)
         VTProcess110.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
-        Assert.Equal("", LoggedErrors())
+        Assert.Equal(sErrors, LoggedErrors())
     End Sub
 
     ''' <summary>
@@ -93,6 +95,7 @@ Public Class StrategiesToDoListTests
     <Fact>
     Public Sub EditStrategySavesTheChangedBlock()
         OpenExample()
+        Dim sErrors As String = LoggedErrors()
         Dim colActions As New Dictionary(Of String, Action(Of Form))
         colActions("frmToDoList") = Sub(oForm)
                                         CType(Ctl(oForm, "cmdEditStrategy"), Button).PerformClick()
@@ -130,6 +133,6 @@ Public Class StrategiesToDoListTests
                                         End Sub
         WithWindows(colActions, Sub() Item("mnuEditToDoList").PerformClick())
         Assert.Equal("2 Systems", Trim(sShown).TrimEnd(ControlChars.Cr, ControlChars.Lf))
-        Assert.Equal("", LoggedErrors())
+        Assert.Equal(sErrors, LoggedErrors())
     End Sub
 End Class

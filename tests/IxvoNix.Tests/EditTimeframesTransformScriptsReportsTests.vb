@@ -1,0 +1,115 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ZenveLor
+Imports VelnoMex
+
+''' <summary>
+''' Edit > Timeframes and Edit > Transform keep what the user edits; a script compiled in the IDE
+''' joins the charts' indicators; the To Do list's Reports show the strategy's report.
+''' </summary>
+Public Class EditTimeframesTransformScriptsReportsTests
+
+    <Fact>
+    Public Sub TimeframesEditedAreKeptInTheProfile()
+        Program.Main()
+        Converted().mnuFileOpenProfileClick("Default")
+        ' The 4 minute timeframe removed.
+        ChooseWithDialog(Of CyraLia.frmTimeframes)(Item("mnuEditVotePCs"),
+                                                   Sub(oForm)
+                                                       Dim oGrid As DataGridView = oForm.Controls.OfType(Of DataGridView)().Single()
+                                                       oGrid.Rows.Remove(oGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(1).Value) = "4"))
+                                                       oForm.AcceptButton.PerformClick()
+                                                   End Sub)
+        Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Periodicity], [Compression] FROM [PeriodSettings]")
+        Dim asKept As New List(Of String)
+        Do While Not rs.EOF
+            asKept.Add(rs.Fields(0).Value & "/" & rs.Fields(1).Value)
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        Assert.Equal({"1/1", "2/1"}, asKept.ToArray())
+        Dim nShown As Integer
+        ChooseWithDialog(Of CyraLia.frmTimeframes)(Item("mnuEditVotePCs"), Sub(oForm) nShown = oForm.Controls.OfType(Of DataGridView)().Single().Rows.Count)
+        Assert.Equal(2, nShown)
+    End Sub
+
+    <Fact>
+    Public Sub TransformSettingsAreKept()
+        Program.Main()
+        Dim sErrors As String = LoggedErrors()
+        ChooseWithDialog(Of CyraLia.frmEditTransform)(Item("mnuEditTransform"),
+                                                      Sub(oForm)
+                                                          CType(Ctl(oForm, "cmbHeight"), ComboBox).SelectedItem = "VTMeasure110.CMeasureVolumeChange"
+                                                          CType(Ctl(oForm, "chkCalculateMaximum"), CheckBox).Checked = True
+                                                          CType(Ctl(oForm, "cmdOK"), Button).PerformClick()
+                                                      End Sub)
+        Dim sFile As String = Path.Combine(msDir, "Transformations", VTProcess110.modMain.goTransform.TransformationName & ".ini")
+        Assert.Equal("CMeasureVolumeChange", CIni.LoadStringFromIni(sFile, "Transform", "Height", ""))
+        ' The transform read back from what was kept shows them.
+        VTProcess110.modMain.goTransform.LoadTransform()
+        Dim sHeight As String = Nothing, bMaximum As Boolean
+        ChooseWithDialog(Of CyraLia.frmEditTransform)(Item("mnuEditTransform"),
+                                                      Sub(oForm)
+                                                          sHeight = CStr(CType(Ctl(oForm, "cmbHeight"), ComboBox).SelectedItem)
+                                                          bMaximum = CType(Ctl(oForm, "chkCalculateMaximum"), CheckBox).Checked
+                                                      End Sub)
+        Assert.Equal("VTMeasure110.CMeasureVolumeChange", sHeight)
+        Assert.True(bMaximum)
+        Assert.Equal(sErrors, LoggedErrors())
+    End Sub
+
+    ''' <summary>The IDE (behind the PRO licence: reached here as the program reaches it) compiles an indicator script.</summary>
+    <Fact>
+    Public Sub CompiledScriptIndicatorIsOfferedOnTheCharts()
+        Program.Main()
+        Directory.CreateDirectory(Path.Combine(msDir, "VBA", "Indicators"))
+        File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "Spread.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
+        Dim sErrors As String = Nothing
+        Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
+        Dim asIndicators() As String = Nothing
+        ChooseWithDialog(Of Form)(Item("mnuEditChartOptions"),
+                                  Sub(oForm) asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray())
+        Assert.Contains("Spread", asIndicators)
+    End Sub
+
+    ''' <summary>
+    ''' The To Do list's Reports (the process layer's print setup): the report setup opens on the
+    ''' strategy's performance summary, whose view shows the analysis' trades.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportsShowTheStrategysSummary()
+        Program.Main()
+        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
+        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        Converted().mnuFileOpenProfileClick("Default")
+        goOTProcessCallback.RunTestsAndSignals(True, True, Now, Now, 0, False, enuNeuralNetworkPass.enuAnalyze, False, False, False)
+        goOTProcessCallback.ProcessCommands(False, True)
+        Dim oSummary As DataView = Nothing
+        Dim oTimer As New Timer With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim oSetup As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmReportSetup")
+                                    Dim oReport As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmReport")
+                                    If Not oReport Is Nothing Then
+                                        oTimer.Stop()
+                                        Dim oTab As TabPage = oReport.Controls.Find("crvReport", True)(0).Controls.OfType(Of TabControl)().First().TabPages.Cast(Of TabPage)().First(Function(t) t.Text = "Perf_Summ_Both")
+                                        oSummary = CType(oTab.Controls.OfType(Of DataGridView)().First().DataSource, DataView)
+                                        oReport.Close()
+                                        oSetup.Close()
+                                    ElseIf Not oSetup Is Nothing AndAlso oSetup.Tag Is Nothing Then
+                                        ' The daily timeframe chosen; the report is the one the setup shows selected.
+                                        oSetup.Tag = True
+                                        Dim oPeriods As ComboBox = CType(oSetup.Controls.Find("ctlCmbPC", True)(0), ComboBox)
+                                        oPeriods.SelectedIndex = oPeriods.FindStringExact(CProfile.GetPeriod(enuPeriodicity.enuPeriodDaily, 1).Description)
+                                        oSetup.BeginInvoke(New Action(Sub() CType(oSetup.Controls.Find("cmdView", True)(0), Button).PerformClick()))
+                                    End If
+                                End Sub
+        oTimer.Start()
+        goOTProcessCallback.EditPrintSetup()
+        oTimer.Dispose()
+        Assert.True(oSummary IsNot Nothing, LoggedErrors())
+        Dim oRow As DataRowView = oSummary.Cast(Of DataRowView)().First(Function(r) CStr(r("Item")) = "Example")
+        Assert.True(CInt(oRow("BTTotalTrades")) > 0)
+    End Sub
+
+End Class
