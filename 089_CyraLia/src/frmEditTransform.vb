@@ -25,8 +25,6 @@ Public Class frmEditTransform
     Private ReadOnly maoMeasures() As ComboBox = {New ComboBox With {.Name = "cmbHeight"}, New ComboBox With {.Name = "cmbRadius"}, New ComboBox With {.Name = "cmbBodyColor"}, New ComboBox With {.Name = "cmbRoofColor"}}
     Private ReadOnly malLabels() As Label = {New Label, New Label, New Label, New Label, New Label, New Label}
 
-    Private Shared ReadOnly manPeriodicities() As enuPeriodicity = {enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly, enuPeriodicity.enuPeriodMonthly}
-
     Public Sub New()
         MyBase.New()
         Name = "frmEditTransform"
@@ -96,10 +94,10 @@ Public Class frmEditTransform
             Dim sProgID As String = If(aoMeasures(nIndex) Is Nothing, String.Empty, aoMeasures(nIndex).ProgID)
             maoMeasures(nIndex).SelectedItem = maoMeasures(nIndex).Items.Cast(Of String)().FirstOrDefault(Function(s) String.Compare(s, sProgID, True) = 0 OrElse (Len(sProgID) > 0 AndAlso s.EndsWith("." & sProgID, StringComparison.OrdinalIgnoreCase)))
         Next
-        For Each nPeriodicity As enuPeriodicity In manPeriodicities
-            cmbPeriodicity.Items.Add(TL([Enum].GetName(GetType(enuPeriodicity), nPeriodicity).Replace("enuPeriod", "")))
+        For Each nPeriodicity As enuPeriodicity In frmTimeframes.manPeriodicities
+            cmbPeriodicity.Items.Add(frmTimeframes.PeriodicityName(nPeriodicity))
         Next
-        cmbPeriodicity.SelectedIndex = Math.Max(0, Array.IndexOf(manPeriodicities, goTransform.Periodicity))
+        cmbPeriodicity.SelectedIndex = Math.Max(0, Array.IndexOf(frmTimeframes.manPeriodicities, goTransform.Periodicity))
         txtCompression.Text = CStr(goTransform.Compression)
         chkCalculateMaximum.Checked = goTransform.CalculateMaxValue
     End Sub
@@ -117,7 +115,7 @@ Public Class frmEditTransform
         goTransform.TransformationBodyColor = goTransform.CreateMeasurement(CStr(maoMeasures(2).SelectedItem))
         goTransform.TransformationRoofColor = goTransform.CreateMeasurement(CStr(maoMeasures(3).SelectedItem))
         goTransform.CalculateMaxValue = chkCalculateMaximum.Checked
-        goTransform.PeriodicityCompression(manPeriodicities(cmbPeriodicity.SelectedIndex), nCompression)
+        goTransform.PeriodicityCompression(frmTimeframes.manPeriodicities(cmbPeriodicity.SelectedIndex), nCompression)
         IO.Directory.CreateDirectory(VelnoMex.modAppUtils.AppPath & "\Transformations")
         goTransform.SaveTransform()
         goTransform.SaveUserPreferences()

@@ -25,7 +25,7 @@ Public Class frmTimeframes
     Private ReadOnly colCompression As New DataGridViewTextBoxColumn
     Private ReadOnly colAnalysis As New DataGridViewCheckBoxColumn
 
-    Private Shared ReadOnly manPeriodicities() As enuPeriodicity = {enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly, enuPeriodicity.enuPeriodMonthly}
+    Friend Shared ReadOnly manPeriodicities() As enuPeriodicity = {enuPeriodicity.enuPeriodMinutes, enuPeriodicity.enuPeriodDaily, enuPeriodicity.enuPeriodWeekly, enuPeriodicity.enuPeriodMonthly}
 
     Public Sub New()
         MyBase.New()
@@ -73,7 +73,7 @@ Public Class frmTimeframes
         cmdCancel.Text = TL("&Cancel")
     End Sub
 
-    Private Shared Function PeriodicityName(ByVal nPeriodicity As enuPeriodicity) As String
+    Friend Shared Function PeriodicityName(ByVal nPeriodicity As enuPeriodicity) As String
         Return TL([Enum].GetName(GetType(enuPeriodicity), nPeriodicity).Replace("enuPeriod", ""))
     End Function
 
