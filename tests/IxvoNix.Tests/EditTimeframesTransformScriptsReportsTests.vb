@@ -8,11 +8,15 @@ Imports VelnoMex
 ''' joins the charts' indicators; the To Do list's Reports show the strategy's report.
 ''' </summary>
 Public Class EditTimeframesTransformScriptsReportsTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StrategiesToDoListTests.BackToDefault()
+    End Sub
 
     <Fact>
     Public Sub TimeframesEditedAreKeptInTheProfile()
-        Program.Main()
-        Converted().mnuFileOpenProfileClick("Default")
+        StrategiesToDoListTests.OpenExample()
         ' The 4 minute timeframe removed.
         ChooseWithDialog(Of CyraLia.frmTimeframes)(Item("mnuEditVotePCs"),
                                                    Sub(oForm)
@@ -78,11 +82,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
     ''' </summary>
     <Fact>
     Public Sub ReportsShowTheStrategysSummary()
-        Program.Main()
-        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
-        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
-        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
-        Converted().mnuFileOpenProfileClick("Default")
+        StrategiesToDoListTests.OpenExample()
         goOTProcessCallback.RunTestsAndSignals(True, True, Now, Now, 0, False, enuNeuralNetworkPass.enuAnalyze, False, False, False)
         goOTProcessCallback.ProcessCommands(False, True)
         Dim oSummary As DataView = Nothing

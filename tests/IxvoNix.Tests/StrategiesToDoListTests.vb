@@ -9,21 +9,42 @@ Imports VelnoMex
 ''' strategy editor.
 ''' </summary>
 Public Class StrategiesToDoListTests
+    Implements IDisposable
 
-    ''' <summary>The example profile opened anew, with its strategy as the build lays it out.</summary>
-    Private Shared Sub OpenExample()
+    ''' <summary>
+    ''' A fresh copy of the example profile (its symbols ACME and BOLT, whatever other tests added to
+    ''' the example) opened, with its strategy as the build lays it out.
+    ''' </summary>
+    Friend Shared Sub OpenExample()
         Program.Main()
+        ' As a user starts the program (not the self-tests' automatic run, which other tests start).
+        goGlobals.AutoTesting = False
         Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        For Each sFile As String In Directory.GetFiles(Path.Combine(msDir, "Strategies"), "*.ots")
+            File.Delete(sFile)
+        Next
         File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
-        Converted().mnuFileOpenProfileClick("Default")
+        Dim sProfile As String = "Example" & Now.Ticks
+        File.Copy(Path.Combine(sOut, "PROFILES", "Default.vtp"), Path.Combine(msDir, "PROFILES", sProfile & ".vtp"))
+        Converted().mnuFileOpenProfileClick(sProfile)
     End Sub
+
+    ''' <summary>The example profile (PROFILES\Default.vtp) open again for the tests that follow.</summary>
+    Friend Shared Sub BackToDefault()
+        If modUtilityMain.goProfile.Name <> "Default" Then Converted().mnuFileOpenProfileClick("Default")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BackToDefault()
+    End Sub
+
+    Private Shared moError As Exception
 
     ''' <summary>
     ''' While oRun runs, each window the program shows (modal, one in another) gets the action of its
     ''' name, once, from its own message loop.
     ''' </summary>
-    Private Shared moError As Exception
 
     Private Shared Sub WithWindows(ByVal colActions As Dictionary(Of String, Action(Of Form)), ByVal oRun As Action)
         Dim colDone As New HashSet(Of Form)
@@ -75,10 +96,11 @@ Public Class StrategiesToDoListTests
             rs.MoveNext()
         Loop
         rs.Close()
-        Assert.True(colTrades.ContainsKey("ACME") AndAlso colTrades("ACME") > 0 AndAlso colTrades.ContainsKey("BOLT") AndAlso colTrades("BOLT") > 0, ErrorLog())
+        Assert.True(colTrades.ContainsKey("ACME") AndAlso colTrades("ACME") > 0 AndAlso colTrades.ContainsKey("BOLT") AndAlso colTrades("BOLT") > 0, String.Join(", ", colTrades.Select(Function(p) p.Key & " " & p.Value)))
         ' ...which the focus list shows in the strategy's column...
         Dim oGrid As DataGridView = CType(Ctl(Program.Main(), "FocusList"), DataGridView)
-        Assert.True(oGrid.Rows.Cast(Of DataGridViewRow)().All(Function(r) Len(CStr(r.Cells("Strategy_Example").Value)) > 0))
+        Dim asShown() As String = oGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) {"ACME", "BOLT"}.Contains(CStr(r.Cells("Symbol").Value))).Select(Function(r) CStr(r.Cells("Strategy_Example").Value)).ToArray()
+        Assert.True(asShown.Length = 2 AndAlso asShown.All(Function(s) Len(s) > 0), String.Join(", ", asShown))
         ' ...and the chart of ACME draws the strategies' voted signals of its analysis.
         Dim oAnalyze As VTProcess110.CAnalyze = VTProcess110.modMain.goAnalyzeServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
         Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing, anAlign() As Short = Nothing, anWant() As Short = Nothing
