@@ -437,6 +437,7 @@ Partial Public Class CVTMain
             goProfile.LoadPeriods(True)
             moLaunch.LoadTimeframes()
         End If
+        oForm.Dispose()
     End Sub
 
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
@@ -664,7 +665,9 @@ Partial Public Class CVTMain
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
         ' The transform's settings (089's window over goTransform); the symbols are laid out anew by them.
-        If ShowDialogForm(New CyraLia.frmEditTransform) = DialogResult.OK Then goWorld.Transform()
+        Using oForm As New CyraLia.frmEditTransform
+            If ShowDialogForm(oForm) = DialogResult.OK Then goWorld.Transform()
+        End Using
     End Sub
 
     Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick

@@ -71,8 +71,12 @@ Public Class EditTimeframesTransformScriptsReportsTests
         Dim sErrors As String = Nothing
         Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
         Dim asIndicators() As String = Nothing
-        ChooseWithDialog(Of Form)(Item("mnuEditChartOptions"),
-                                  Sub(oForm) asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray())
+        StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                                                {"frmChartOptions", Sub(oForm)
+                                                                        asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
+                                                                        oForm.Close()
+                                                                    End Sub}},
+                                            Sub() Item("mnuEditChartOptions").PerformClick())
         Assert.Contains("Spread", asIndicators)
     End Sub
 

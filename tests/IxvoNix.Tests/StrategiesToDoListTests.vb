@@ -45,8 +45,7 @@ Public Class StrategiesToDoListTests
     ''' While oRun runs, each window the program shows (modal, one in another) gets the action of its
     ''' name, once, from its own message loop.
     ''' </summary>
-
-    Private Shared Sub WithWindows(ByVal colActions As Dictionary(Of String, Action(Of Form)), ByVal oRun As Action)
+    Friend Shared Sub WithWindows(ByVal colActions As Dictionary(Of String, Action(Of Form)), ByVal oRun As Action)
         Dim colDone As New HashSet(Of Form)
         Dim oTimer As New Timer With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
@@ -99,8 +98,12 @@ Public Class StrategiesToDoListTests
         Assert.True(colTrades.ContainsKey("ACME") AndAlso colTrades("ACME") > 0 AndAlso colTrades.ContainsKey("BOLT") AndAlso colTrades("BOLT") > 0, String.Join(", ", colTrades.Select(Function(p) p.Key & " " & p.Value)))
         ' ...which the focus list shows in the strategy's column...
         Dim oGrid As DataGridView = CType(Ctl(Program.Main(), "FocusList"), DataGridView)
-        Dim asShown() As String = oGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) {"ACME", "BOLT"}.Contains(CStr(r.Cells("Symbol").Value))).Select(Function(r) CStr(r.Cells("Strategy_Example").Value)).ToArray()
-        Assert.True(asShown.Length = 2 AndAlso asShown.All(Function(s) Len(s) > 0), String.Join(", ", asShown))
+        Dim asShown() As String = Nothing
+        ' (a changed symbol's row is drawn anew at the list's next timer tick)
+        Assert.True(WaitFor(Function()
+                                asShown = oGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) {"ACME", "BOLT"}.Contains(CStr(r.Cells("Symbol").Value))).Select(Function(r) CStr(r.Cells("Strategy_Example").Value)).ToArray()
+                                Return asShown.Length = 2 AndAlso asShown.All(Function(s) Len(s) > 0)
+                            End Function), String.Join(", ", asShown))
         ' ...and the chart of ACME draws the strategies' voted signals of its analysis.
         Dim oAnalyze As VTProcess110.CAnalyze = VTProcess110.modMain.goAnalyzeServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
         Dim anSig() As Integer = Nothing, anRec() As Integer = Nothing, anAlign() As Short = Nothing, anWant() As Short = Nothing
