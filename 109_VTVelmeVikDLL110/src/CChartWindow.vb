@@ -19,7 +19,8 @@ Friend Class CChartWindow
     Private moSurface As CGDIPlus
     Private ReadOnly moChart As New CChart
     Private moRTData As CRTData
-    Private moAnalyze As CAnalyze
+    ''' <summary>The symbol's analysis, which the chart's plots of trade plans ask for.</summary>
+    Private moAnalysis As CAnalyze
     Private mtSymbol As tSymbol
     Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
     Private mnCompression As Short = 1
@@ -83,13 +84,14 @@ Friend Class CChartWindow
             moRTData = modMain.goDataServer.GetReferenceVTEx(.sSymbol, If(Len(.sDisplaySymbol) > 0, .sDisplaySymbol, .sSymbol), .sName, .sCountry, .sExchange, .sGroup, .nSymbolType, sDataSource, sDataPath, True, True, moChart, Nothing)
         End With
         If Not moRTData Is Nothing Then moRTData.RequestAllMissingData(False, 0, True, CPeriod.IsIntradayPeriodicity(nPeriodicity))
-        Dim oOldAnalyze As CAnalyze = moAnalyze
-        moAnalyze = modMain.goAnalyzeServer.GetReference(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nSymbolType, Nothing)
-        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalyze, tSymbol, tSymbol, nPeriodicity, nCompression)
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, Nothing)
+        With tSymbol
+            moAnalysis = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+        End With
+        moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalysis, tSymbol, tSymbol, nPeriodicity, nCompression)
         ' The template's look (the signals' row among its visible parts) holds from the chart's first drawing.
         moChart.ApplyTemplate(False, False, CChartTemplate.enuTemplateUpdate.enuMainGraph)
         If Not oOld Is Nothing AndAlso Not oOld Is moRTData Then modMain.goDataServer.FreeReference(oOld, moChart)
-        If Not oOldAnalyze Is Nothing Then modMain.goAnalyzeServer.FreeReference(oOldAnalyze, Nothing)
         Window.Refresh()
         Render()
     End Sub
@@ -99,7 +101,7 @@ Friend Class CChartWindow
         If moRTData Is Nothing Then Exit Sub
         Dim oDP As IOTDP = moRTData.DPObject(mnPeriodicity, mnCompression)
         If oDP Is Nothing Then Exit Sub
-        moChart.Initialize(moRTData, oDP, moAnalyze, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
+        moChart.Initialize(moRTData, oDP, moAnalysis, mtSymbol, mtSymbol, mnPeriodicity, mnCompression)
         Render()
     End Sub
 
@@ -173,9 +175,8 @@ Friend Class CChartWindow
     ''' <summary>The chart lets go of its data and its surface.</summary>
     Friend Sub Close()
         If Not moRTData Is Nothing Then modMain.goDataServer.FreeReference(moRTData, moChart)
+        If Not moAnalysis Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalysis, Nothing)
         moRTData = Nothing
-        If Not moAnalyze Is Nothing Then modMain.goAnalyzeServer.FreeReference(moAnalyze, Nothing)
-        moAnalyze = Nothing
         If Not moSurface Is Nothing Then moSurface.Terminate()
         moSurface = Nothing
     End Sub
