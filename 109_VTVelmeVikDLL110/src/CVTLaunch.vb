@@ -206,13 +206,13 @@ Partial Public Class CVTLaunch
         ' against them.
         Dim sBadPlugin As String = moVotingEngineLib.WaitInitVotingEngine()
         If Len(sBadPlugin) > 0 Then Log("Plug-in not loaded: {0}", sBadPlugin)
+        ' The scripts the IDE compiles (those compiled at the start too) or deletes join or leave the
+        ' voting engine's lists (the charts' indicators, the systems) and the chart templates.
+        moIDE.AddVBAScriptNotification(moVotingEngineLib)
+        moIDE.AddVBAScriptNotification(moChartTemplateMgr)
         moIDE.InitCompileGlobals()
         ' The transformation the user chose (its measurements are plug-ins, loaded by now).
         modMain.goTransform.LoadTransform()
-        ' The scripts the IDE compiles or deletes join or leave the voting engine's lists (the charts'
-        ' indicators, the systems) and the chart templates.
-        moIDE.AddVBAScriptNotification(moVotingEngineLib)
-        moIDE.AddVBAScriptNotification(moChartTemplateMgr)
 
         ' The brokerage engine: the paper accounts and the trade plans.
         StartBrokerage()

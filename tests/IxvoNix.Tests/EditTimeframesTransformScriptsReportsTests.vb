@@ -14,16 +14,20 @@ Public Class EditTimeframesTransformScriptsReportsTests
         StrategiesToDoListTests.BackToDefault()
     End Sub
 
+    ''' <summary>The menu command's window gets the action (which closes it).</summary>
+    Private Shared Sub Shown(ByVal sForm As String, ByVal sItem As String, ByVal oAction As Action(Of Form))
+        StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {{sForm, oAction}}, Sub() Item(sItem).PerformClick())
+    End Sub
+
     <Fact>
     Public Sub TimeframesEditedAreKeptInTheProfile()
         StrategiesToDoListTests.OpenExample()
         ' The 4 minute timeframe removed.
-        ChooseWithDialog(Of CyraLia.frmTimeframes)(Item("mnuEditVotePCs"),
-                                                   Sub(oForm)
-                                                       Dim oGrid As DataGridView = oForm.Controls.OfType(Of DataGridView)().Single()
-                                                       oGrid.Rows.Remove(oGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(1).Value) = "4"))
-                                                       oForm.AcceptButton.PerformClick()
-                                                   End Sub)
+        Shown("frmTimeframes", "mnuEditVotePCs", Sub(oForm)
+                                                     Dim oGrid As DataGridView = oForm.Controls.OfType(Of DataGridView)().Single()
+                                                     oGrid.Rows.Remove(oGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(1).Value) = "4"))
+                                                     oForm.AcceptButton.PerformClick()
+                                                 End Sub)
         Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Periodicity], [Compression] FROM [PeriodSettings]")
         Dim asKept As New List(Of String)
         Do While Not rs.EOF
@@ -33,7 +37,10 @@ Public Class EditTimeframesTransformScriptsReportsTests
         rs.Close()
         Assert.Equal({"1/1", "2/1"}, asKept.ToArray())
         Dim nShown As Integer
-        ChooseWithDialog(Of CyraLia.frmTimeframes)(Item("mnuEditVotePCs"), Sub(oForm) nShown = oForm.Controls.OfType(Of DataGridView)().Single().Rows.Count)
+        Shown("frmTimeframes", "mnuEditVotePCs", Sub(oForm)
+                                                     nShown = oForm.Controls.OfType(Of DataGridView)().Single().Rows.Count
+                                                     oForm.Close()
+                                                 End Sub)
         Assert.Equal(2, nShown)
     End Sub
 
@@ -41,8 +48,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
     Public Sub TransformSettingsAreKept()
         Program.Main()
         Dim sErrors As String = LoggedErrors()
-        ChooseWithDialog(Of CyraLia.frmEditTransform)(Item("mnuEditTransform"),
-                                                      Sub(oForm)
+        Shown("frmEditTransform", "mnuEditTransform", Sub(oForm)
                                                           CType(Ctl(oForm, "cmbHeight"), ComboBox).SelectedItem = "VTMeasure110.CMeasureVolumeChange"
                                                           CType(Ctl(oForm, "chkCalculateMaximum"), CheckBox).Checked = True
                                                           CType(Ctl(oForm, "cmdOK"), Button).PerformClick()
@@ -52,10 +58,10 @@ Public Class EditTimeframesTransformScriptsReportsTests
         ' The transform read back from what was kept shows them.
         VTProcess110.modMain.goTransform.LoadTransform()
         Dim sHeight As String = Nothing, bMaximum As Boolean
-        ChooseWithDialog(Of CyraLia.frmEditTransform)(Item("mnuEditTransform"),
-                                                      Sub(oForm)
+        Shown("frmEditTransform", "mnuEditTransform", Sub(oForm)
                                                           sHeight = CStr(CType(Ctl(oForm, "cmbHeight"), ComboBox).SelectedItem)
                                                           bMaximum = CType(Ctl(oForm, "chkCalculateMaximum"), CheckBox).Checked
+                                                          oForm.Close()
                                                       End Sub)
         Assert.Equal("VTMeasure110.CMeasureVolumeChange", sHeight)
         Assert.True(bMaximum)
@@ -71,12 +77,10 @@ Public Class EditTimeframesTransformScriptsReportsTests
         Dim sErrors As String = Nothing
         Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
         Dim asIndicators() As String = Nothing
-        StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
-                                                {"frmChartOptions", Sub(oForm)
-                                                                        asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
-                                                                        oForm.Close()
-                                                                    End Sub}},
-                                            Sub() Item("mnuEditChartOptions").PerformClick())
+        Shown("frmChartOptions", "mnuEditChartOptions", Sub(oForm)
+                                                            asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
+                                                            oForm.Close()
+                                                        End Sub)
         Assert.Contains("Spread", asIndicators)
     End Sub
 
@@ -90,27 +94,20 @@ Public Class EditTimeframesTransformScriptsReportsTests
         goOTProcessCallback.RunTestsAndSignals(True, True, Now, Now, 0, False, enuNeuralNetworkPass.enuAnalyze, False, False, False)
         goOTProcessCallback.ProcessCommands(False, True)
         Dim oSummary As DataView = Nothing
-        Dim oTimer As New Timer With {.Interval = 100}
-        AddHandler oTimer.Tick, Sub()
-                                    Dim oSetup As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmReportSetup")
-                                    Dim oReport As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmReport")
-                                    If Not oReport Is Nothing Then
-                                        oTimer.Stop()
-                                        Dim oTab As TabPage = oReport.Controls.Find("crvReport", True)(0).Controls.OfType(Of TabControl)().First().TabPages.Cast(Of TabPage)().First(Function(t) t.Text = "Perf_Summ_Both")
-                                        oSummary = CType(oTab.Controls.OfType(Of DataGridView)().First().DataSource, DataView)
-                                        oReport.Close()
-                                        oSetup.Close()
-                                    ElseIf Not oSetup Is Nothing AndAlso oSetup.Tag Is Nothing Then
-                                        ' The daily timeframe chosen; the report is the one the setup shows selected.
-                                        oSetup.Tag = True
-                                        Dim oPeriods As ComboBox = CType(oSetup.Controls.Find("ctlCmbPC", True)(0), ComboBox)
-                                        oPeriods.SelectedIndex = oPeriods.FindStringExact(CProfile.GetPeriod(enuPeriodicity.enuPeriodDaily, 1).Description)
-                                        oSetup.BeginInvoke(New Action(Sub() CType(oSetup.Controls.Find("cmdView", True)(0), Button).PerformClick()))
-                                    End If
-                                End Sub
-        oTimer.Start()
-        goOTProcessCallback.EditPrintSetup()
-        oTimer.Dispose()
+        StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+            {"frmReportSetup", Sub(oSetup)
+                                   ' The daily timeframe chosen; the report is the one the setup shows selected.
+                                   Dim oPeriods As ComboBox = CType(oSetup.Controls.Find("ctlCmbPC", True)(0), ComboBox)
+                                   oPeriods.SelectedIndex = oPeriods.FindStringExact(CProfile.GetPeriod(enuPeriodicity.enuPeriodDaily, 1).Description)
+                                   CType(Ctl(oSetup, "cmdView"), Button).PerformClick()
+                                   oSetup.Close()
+                               End Sub},
+            {"frmReport", Sub(oReport)
+                              Dim oTab As TabPage = oReport.Controls.Find("crvReport", True)(0).Controls.OfType(Of TabControl)().First().TabPages.Cast(Of TabPage)().First(Function(t) t.Text = "Perf_Summ_Both")
+                              oSummary = CType(oTab.Controls.OfType(Of DataGridView)().First().DataSource, DataView)
+                              oReport.Close()
+                          End Sub}},
+            Sub() goOTProcessCallback.EditPrintSetup())
         Assert.True(oSummary IsNot Nothing, LoggedErrors())
         Dim oRow As DataRowView = oSummary.Cast(Of DataRowView)().First(Function(r) CStr(r("Item")) = "Example")
         Assert.True(CInt(oRow("BTTotalTrades")) > 0)

@@ -43,12 +43,23 @@ Public Class StrategiesToDoListTests
 
     ''' <summary>
     ''' While oRun runs, each window the program shows (modal, one in another) gets the action of its
-    ''' name, once, from its own message loop.
+    ''' name, once, from its own message loop. A modal window still open after 45 s (one no action
+    ''' closes, a message box) is closed, so the test ends, and fails.
     ''' </summary>
     Friend Shared Sub WithWindows(ByVal colActions As Dictionary(Of String, Action(Of Form)), ByVal oRun As Action)
         Dim colDone As New HashSet(Of Form)
+        Dim dEnd As Date = Now.AddSeconds(45)
         Dim oTimer As New Timer With {.Interval = 100}
         AddHandler oTimer.Tick, Sub()
+                                    If Now > dEnd Then
+                                        For Each oForm As Form In OpenForms(Of Form)().AsEnumerable().Reverse()
+                                            If oForm.Visible AndAlso oForm.Modal Then
+                                                If moError Is Nothing Then moError = New TimeoutException("Still open: " & oForm.Text)
+                                                oForm.Close()
+                                            End If
+                                        Next
+                                        Exit Sub
+                                    End If
                                     For Each oForm As Form In OpenForms(Of Form)()
                                         If oForm.Visible AndAlso colActions.ContainsKey(oForm.GetType().Name) AndAlso colDone.Add(oForm) Then
                                             Dim oShown As Form = oForm
@@ -79,12 +90,14 @@ Public Class StrategiesToDoListTests
         OpenExample()
         Dim sErrors As String = LoggedErrors()
         Dim sDate As String = Nothing
-        ChooseWithDialog(Of CyraLia.frmToDoList)(Item("mnuEditToDoList"),
-                                                 Sub(oForm)
-                                                     CType(Ctl(oForm, "optForceForAll"), RadioButton).Checked = True
-                                                     CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
-                                                     sDate = Ctl(oForm, "lblAnalyzeDate").Text
-                                                 End Sub)
+        WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                        {"frmToDoList", Sub(oForm)
+                                            CType(Ctl(oForm, "optForceForAll"), RadioButton).Checked = True
+                                            CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
+                                            sDate = Ctl(oForm, "lblAnalyzeDate").Text
+                                            oForm.Close()
+                                        End Sub}},
+                    Sub() Item("mnuEditToDoList").PerformClick())
         goOTProcessCallback.ProcessCommands(False, True)
         Assert.Equal(goGlobals.OT_Now().ToShortDateString, sDate)
         ' Each symbol has its row of the strategy's daily signals and back-test in the focus list's table...
