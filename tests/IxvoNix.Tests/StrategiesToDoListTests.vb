@@ -78,6 +78,10 @@ Public Class StrategiesToDoListTests
         moError = Nothing
         oRun()
         oTimer.Dispose()
+        ' The windows are done with (the program makes each anew): disposed here, not left to a finalizer.
+        For Each oForm As Form In colDone
+            If Not oForm.IsDisposed Then oForm.Dispose()
+        Next
         Assert.Null(moError)
     End Sub
 
