@@ -8,7 +8,8 @@ Imports CyraLia
 ''' <summary>
 ''' A chart in one of the program's windows: the window's GDI+ surface (103's CGDIPlus, put on
 ''' the window when its handle is made) with the chart (089's CChart) on it, bound to a symbol's
-''' data object from the data server. The window's events (size, paint, mouse, wheel, keys) come
+''' data object from the data server and to its analysis (whose strategies' signals the chart
+''' draws). The window's events (size, paint, mouse, wheel, keys) come
 ''' here by the window's id.
 ''' </summary>
 Friend Class CChartWindow
@@ -89,6 +90,8 @@ Friend Class CChartWindow
             moAnalysis = If(modMain.goAnalyzeServer Is Nothing, Nothing, modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, moChart))
         End With
         moChart.Initialize(moRTData, If(moRTData Is Nothing, Nothing, moRTData.DPObject(nPeriodicity, nCompression)), moAnalysis, tSymbol, tSymbol, nPeriodicity, nCompression)
+        ' The template's look (the signals' row among its visible parts) holds from the chart's first drawing.
+        moChart.ApplyTemplate(False, False, CChartTemplate.enuTemplateUpdate.enuMainGraph)
         If Not oOld Is Nothing AndAlso Not oOld Is moRTData Then modMain.goDataServer.FreeReference(oOld, moChart)
         Window.Refresh()
         Render()

@@ -62,6 +62,7 @@ Friend Class CFocusList
             oGrid.Columns.Add(sColumn, TL(sColumn))
             oGrid.Columns(sColumn).Width = CInt(goProfileIni.LoadData("ColumnWidths", sColumn, "80"))
         Next
+        Dim colStrategies As Dictionary(Of String, Dictionary(Of String, Integer)) = StrategyColumns(oGrid)
         Dim sGroup As String = CType(goWorld, CWorld).SelectedGroup
         Dim atSymbols() As tSymbol = Nothing
         goWorld.GetAllSymbols(atSymbols)
@@ -74,6 +75,9 @@ Friend Class CFocusList
             For Each sColumn As String In colColumns
                 aoValues.Add(Value(sColumn, tSymbol, oDP))
             Next
+            For Each colSignals As Dictionary(Of String, Integer) In colStrategies.Values
+                aoValues.Add(If(colSignals.ContainsKey(tSymbol.sSymbol), MaskSignalName(colSignals(tSymbol.sSymbol)), String.Empty))
+            Next
             oGrid.Rows(oGrid.Rows.Add(aoValues.ToArray())).Tag = tSymbol
         Next
         ' The symbols no longer listed are let go of.
@@ -82,6 +86,21 @@ Friend Class CFocusList
             mcolData.Remove(sSymbol)
         Next
     End Sub
+
+    ''' <summary>
+    ''' A column a strategy of the profile, headed by its name: the symbols' last signals in the main
+    ''' timeframe, as the analysis left them in the strategy's focus list table.
+    ''' </summary>
+    Private Shared Function StrategyColumns(ByVal oGrid As DataGridView) As Dictionary(Of String, Dictionary(Of String, Integer))
+        Dim colStrategies As New Dictionary(Of String, Dictionary(Of String, Integer))
+        Dim asStrategies() As String = Nothing
+        goVote.GetStrategyNames(asStrategies)
+        For Each sStrategy As String In If(asStrategies, New String() {})
+            oGrid.Columns.Add("Strategy_" & sStrategy, sStrategy)
+            colStrategies(sStrategy) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        Next
+        Return colStrategies
+    End Function
 
     ''' <summary>
     ''' The symbol's daily bars: the data server's object of the symbol from its data source (as its
@@ -117,13 +136,21 @@ Friend Class CFocusList
             mcolChanged.Clear()
         End SyncLock
         If asChanged.Length = 0 OrElse moGrid Is Nothing OrElse moGrid.IsDisposed Then Exit Sub
+        Dim colStrategies As New Dictionary(Of String, Dictionary(Of String, Integer))
         For Each oRow As DataGridViewRow In moGrid.Rows
             If oRow.Tag Is Nothing OrElse Not asChanged.Contains(CStr(oRow.Cells("Symbol").Value), StringComparer.OrdinalIgnoreCase) Then Continue For
             Dim tSymbol As tSymbol = CType(oRow.Tag, tSymbol)
             Dim oDP As IOTDP = DailyBars(tSymbol)
             For Each oCell As DataGridViewCell In oRow.Cells
                 Dim sColumn As String = moGrid.Columns(oCell.ColumnIndex).Name
-                If sColumn <> "Group" AndAlso sColumn <> "Symbol" Then oCell.Value = Value(sColumn, tSymbol, oDP)
+                If sColumn.StartsWith("Strategy_") Then
+                    ' The strategy's signal, as the symbol's analysis left it.
+                    Dim sStrategy As String = sColumn.Substring(9)
+                    If Not colStrategies.ContainsKey(sStrategy) Then colStrategies(sStrategy) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
+                    oCell.Value = If(colStrategies(sStrategy).ContainsKey(tSymbol.sSymbol), MaskSignalName(colStrategies(sStrategy)(tSymbol.sSymbol)), String.Empty)
+                ElseIf sColumn <> "Group" AndAlso sColumn <> "Symbol" Then
+                    oCell.Value = Value(sColumn, tSymbol, oDP)
+                End If
             Next
         Next
     End Sub

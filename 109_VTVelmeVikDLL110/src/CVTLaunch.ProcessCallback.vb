@@ -320,7 +320,7 @@ Partial Public Class CVTLaunch
         Dim atSymbols() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
             If bGroupComponents OrElse atSymbols(nIndex).nSymbolType <> enuSymbolType.enuSymbolTypeGroup Then
-                moMain.QueueSymbol(atSymbols(nIndex), goGlobals.MainPeriodicity, goGlobals.MainCompression, nCommand)
+                moMain.QueueSymbol(atSymbols(nIndex), goGlobals.MainPeriodicity, goGlobals.MainCompression, nCommand, nTrainingPass)
             End If
         Next
     End Sub
@@ -656,7 +656,7 @@ Partial Public Class CVTLaunch
 
     ''' <summary>Another profile opens: the charts close, the world and the data server take the profile.</summary>
     Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        If Not moMain Is Nothing Then moMain.CloseAllCharts()
+        If Not moMain Is Nothing Then moMain.CloseAllCharts() : moMain.ReleaseAnalyses()
         OpenProfile(sProfilePath)
         LoadTimeframes()
         LoadAlerts()

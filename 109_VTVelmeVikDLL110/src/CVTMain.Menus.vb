@@ -393,10 +393,8 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ' The strategy manager's window (the voting engine's).
-        CType(goVote, VTVotingEngine110.CStrategyManager).EditSettings(goProfile.Name, String.Empty, Nothing)
-        goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
-        goWorld.UpdatePlots()
+        ' The To Do list with the profile's strategies (CVTMain.ToDoList.vb).
+        ShowToDoList()
     End Sub
 
     Public Sub mnuEditEliteTraderClick() Implements IVTMDIMain.mnuEditEliteTraderClick
@@ -404,15 +402,29 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
-        ' The profile's timeframes: the voting engine's list edited, the data server loads them.
+        ' The profile's timeframes: the voting engine's list edited and kept in the profile (its
+        ' PeriodSettings; a timeframe already there keeps its settings), the data server loads them.
         Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
         CType(moLaunch.moSignalWatch, IOTSignalWatch).GetProfileTimeframes(goProfile.Name, anPeriodicity, anCompression, abAnalysis)
         Dim oForm As New CyraLia.frmTimeframes
         oForm.Initialize(anPeriodicity, anCompression, abAnalysis)
         If ShowDialogForm(oForm) = DialogResult.OK Then
+            Dim colPeriods As New List(Of CPeriod)
+            For nIndex As Integer = 0 To goVote.NumPeriods - 1 : colPeriods.Add(goVote.Period(nIndex)) : Next
+            oForm.GetTimeframes(anPeriodicity, anCompression, abAnalysis)
+            goVote.ClearPeriods()
+            For nIndex As Integer = 0 To anPeriodicity.Length - 1
+                Dim nPeriodicity As enuPeriodicity = anPeriodicity(nIndex), nCompression As Short = CShort(anCompression(nIndex))
+                Dim oPeriod As CPeriod = colPeriods.FirstOrDefault(Function(p) p.Periodicity = nPeriodicity AndAlso p.Compression = nCompression)
+                If oPeriod Is Nothing Then oPeriod = New CPeriod(nPeriodicity, nCompression, nPeriodicity, nCompression, "")
+                oPeriod.Analyze = abAnalysis(nIndex)
+                goVote.AddPeriod(oPeriod)
+            Next
+            goProfile.SavePeriods()
             goProfile.LoadPeriods(True)
             moLaunch.LoadTimeframes()
         End If
+        oForm.Dispose()
     End Sub
 
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
@@ -640,8 +652,10 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
-        ' The transform (the charts' symbols laid out by their analysis) is redone.
-        goWorld.Transform()
+        ' The transform's settings (089's window over goTransform); the symbols are laid out anew by them.
+        Using oForm As New CyraLia.frmEditTransform
+            If ShowDialogForm(oForm) = DialogResult.OK Then goWorld.Transform()
+        End Using
     End Sub
 
     Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick

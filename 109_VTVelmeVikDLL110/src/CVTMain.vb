@@ -31,6 +31,8 @@ Partial Public Class CVTMain
     Private ReadOnly mcolCommands As New Queue(Of KeyValuePair(Of enuCommandId, Object))
     ''' <summary>The symbols queued for processing (download, analysis), run by the symbol timer.</summary>
     Private ReadOnly mcolSymbolCommands As New Queue(Of CSymbolCommand)
+    ''' <summary>The symbols' analyses that ran, kept (their signals) for the charts of the symbols until another profile opens.</summary>
+    Private ReadOnly mcolAnalyses As New Dictionary(Of String, CAnalyze)(StringComparer.OrdinalIgnoreCase)
     Private mdLastEODUpdate As Date
 
     ''' <summary>A symbol the process layer queued, and what to do with it.</summary>
@@ -39,6 +41,7 @@ Partial Public Class CVTMain
         Friend nPeriodicity As enuPeriodicity
         Friend nCompression As Short
         Friend nCommand As enuSymbolCommand
+        Friend nPass As enuNeuralNetworkPass = enuNeuralNetworkPass.enuAnalyze
     End Class
 
     Friend Sub New(ByVal oLaunch As CVTLaunch, ByVal oUI As IVTMDIMainUI)
@@ -564,8 +567,8 @@ Partial Public Class CVTMain
         moUI.tmrProcessCmdsEnabled = True
     End Sub
 
-    Friend Sub QueueSymbol(ByVal tSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nCommand As enuSymbolCommand)
-        mcolSymbolCommands.Enqueue(New CSymbolCommand With {.tSymbol = tSymbol, .nPeriodicity = nPeriodicity, .nCompression = nCompression, .nCommand = nCommand})
+    Friend Sub QueueSymbol(ByVal tSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nCommand As enuSymbolCommand, Optional ByVal nPass As enuNeuralNetworkPass = enuNeuralNetworkPass.enuAnalyze)
+        mcolSymbolCommands.Enqueue(New CSymbolCommand With {.tSymbol = tSymbol, .nPeriodicity = nPeriodicity, .nCompression = nCompression, .nCommand = nCommand, .nPass = nPass})
         moUI.tmrProcessSymbolEnabled = True
     End Sub
 
@@ -577,6 +580,13 @@ Partial Public Class CVTMain
 
     Friend Sub ClearSymbolQueue()
         mcolSymbolCommands.Clear()
+    End Sub
+
+    Friend Sub ReleaseAnalyses()
+        For Each oAnalysis As CAnalyze In mcolAnalyses.Values
+            modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+        Next
+        mcolAnalyses.Clear()
     End Sub
 
     ''' <summary>
@@ -601,8 +611,11 @@ Partial Public Class CVTMain
                 If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then
                     Dim oAnalysis As CAnalyze = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                     If Not oAnalysis Is Nothing Then
-                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, enuNeuralNetworkPass.enuAnalyze, False)
-                        modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+                        ' The stored bars of a symbol no chart shows are loaded first, as a chart loads them.
+                        Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+                        If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, False) : modMain.goDataServer.FreeReference(oData, Nothing)
+                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
+                        If mcolAnalyses.ContainsKey(.sSymbol) Then modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing) Else mcolAnalyses(.sSymbol) = oAnalysis
                     End If
                 End If
                 For Each oWindow As CChartWindow In oCharts
@@ -633,7 +646,9 @@ Partial Public Class CVTMain
                     mnuEditDataSettingsClick()
                 Case enuCommandId.enuMDI_ViewBrokerageSettings
                     mnuEditBrokerSettingsClick()
-                Case enuCommandId.enuProfile_EditStrategy, enuCommandId.enuViewTODOList, enuCommandId.enuContinueTODOList
+                Case enuCommandId.enuProfile_EditStrategy
+                    EditStrategy(CStr(vtData))
+                Case enuCommandId.enuViewTODOList, enuCommandId.enuContinueTODOList
                     mnuEditToDoListClick()
                 Case enuCommandId.enuViewPatternSettings
                     mnuEditPatternsClick()
