@@ -150,7 +150,8 @@ Partial Public Class CRTData
                             sngStart = Timer()
                         End If
 
-                        notifyVal.NotifyTick(Me, bAddTick, bLastTick)
+                        ' A trade of this batch counts, also when a quote came after it.
+                        notifyVal.NotifyTick(Me, nNumTrades > 0, bLastTick)
 
                         If goGlobals.DebugStats Then
                             Call Log(notifyVal.Name & " - " & msSymbol & " tick: " & Format((Timer() - sngStart) * 1000, "0.0"))

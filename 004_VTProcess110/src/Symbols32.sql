@@ -57,6 +57,7 @@ CREATE TABLE [Commodities] ([Commodity] TEXT(20) COLLATE NOCASE NOT NULL, [Name]
     [PFactor] DOUBLE, [Margin] DOUBLE, [Typical] REAL, [TickSize] DOUBLE, [Pip] DOUBLE, [LotSize] DOUBLE, [Spread] DOUBLE, [Leverage] DOUBLE,
     [LastTrading] TEXT(50), [RolloverRule] TEXT(50), [Months] TEXT(50), [CCMonths] TEXT(50), [FirstNotice] TEXT(50),
     CONSTRAINT [CommodityKey] PRIMARY KEY ([Commodity]));
+CREATE INDEX [Commodities~SymbolKey] ON [Commodities] ([Commodity]);
 
 -- Lists: the symbol lists the file holds (a list's display name and its table), which the symbol
 -- list window reads of every .vtd in Lists\<country>\ (Edit > Symbol List looks an added symbol up in
