@@ -36,7 +36,8 @@ Public Class FeedTests
             oServer.InitializeRealtimeDirect("", "user", "password", 30)
             WaitFor("the login", Function() oServer.RTConnected())
 
-            Dim oData As CRTData = oServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+            Dim oNotices As New TradeNotices
+            Dim oData As CRTData = oServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, oNotices)
             Assert.NotEqual(0, oData.Handle)
             Dim oDP As IOTDP = oData.DPObject(enuPeriodicity.enuPeriodDaily, 1)
             ' The daily history, as the program's data queue asks for it; trades wait for it.
@@ -50,6 +51,8 @@ Public Class FeedTests
             WaitFor("a trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) <> Date.MinValue)
             Dim dTrade As Date = oData.GetRTFieldDate(enuField.enuFieldTradeTime)
             WaitFor("the next trade", Function() oData.GetRTFieldDate(enuField.enuFieldTradeTime) > dTrade)
+            ' The listeners hear of the trades as trades (a quote follows each one in the same batch).
+            WaitFor("a trade's notice", Function() oNotices.bTrade)
             If oDP.TradePeriodPC.InSession(dTrade) Then
                 ' In the session today's bar closes at the trade and spans it.
                 WaitFor("the bar at the trade", Function() oDP.Close(oDP.NumRec - 1) = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast)))
@@ -65,5 +68,28 @@ Public Class FeedTests
             oServer.Terminate()
         End Using
     End Sub
+
+    ''' <summary>A listener of the data object: whether a tick notice told of a trade.</summary>
+    Private Class TradeNotices
+        Implements IOTDataNotify
+        Friend bTrade As Boolean
+        Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+            Me.bTrade = Me.bTrade OrElse bTrade
+        End Sub
+        Private Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+        End Sub
+        Private Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+        End Sub
+        Private ReadOnly Property Name As String Implements IOTDataNotify.Name
+            Get
+                Return "FeedTests"
+            End Get
+        End Property
+        Private ReadOnly Property IsChart As Boolean Implements IOTDataNotify.IsChart
+            Get
+                Return False
+            End Get
+        End Property
+    End Class
 
 End Class
