@@ -4,12 +4,16 @@
 ' address of the appSettings key ListenHost (127.0.0.1), and serves made end-of-day history for a
 ' few symbols (MadeSymbols): daily bars on weekdays from MadeStart to MadeEnd, a smooth walk that
 ' differs a symbol. It answers the logon (a user name is required), a symbol's history between two
-' dates, a quote and several quotes of a day, the keep-alive query and the data update request
-' (no update files: it reports the made history's last date). Other symbols are unknown.
+' dates, a quote and several quotes of a day, the keep-alive query and the data update request of
+' the batch download: the stocks get the daily quote files of the made days after their last
+' complete day, each zipped and sent as a file of the connection (a subscriptions update, or another
+' symbol type, gets none). Other symbols are unknown.
 
 Option Strict Off
 Option Explicit On
 
+Imports System.IO
+Imports ICSharpCode.SharpZipLib.Zip
 Imports MelvaVik
 Imports ObviRia
 Imports TELDAREL
@@ -19,7 +23,7 @@ Public Class COmniDataServer
 
     Public Shared ReadOnly MadeSymbols() As String = {"ACME", "BOLT", "CRUX"}
     Public Shared ReadOnly MadeStart As New Date(2023, 1, 2)
-    Public Shared ReadOnly MadeEnd As New Date(2023, 12, 29)
+    Public Shared ReadOnly MadeEnd As New Date(2024, 2, 29)
 
     Private moCommManager As CCommManager
 
@@ -79,12 +83,50 @@ Public Class COmniDataServer
         Return True
     End Function
 
+    ''' <summary>
+    ''' The daily quote files of the made days after dAfter, as the batch download keeps them in its
+    ''' quotes folder: a file a day (yyyymmdd.quo, written by 092's CFileDatabase) with each made
+    ''' symbol's bar of that day, zipped (yyyymmdd.zip) in sFolder. dLast is the last day of them
+    ''' (dAfter when there is none).
+    ''' </summary>
+    Public Shared Function MakeQuoteFiles(ByVal dAfter As Date, ByVal sFolder As String, ByRef dLast As Date) As String()
+        Dim oDays As New SortedList(Of Date, SortedList)
+        For Each sSymbol As String In MadeSymbols
+            Dim adDate() As Date = Nothing, afOpen() As Single = Nothing, afHigh() As Single = Nothing, afLow() As Single = Nothing, afClose() As Single = Nothing, afVolume() As Single = Nothing
+            MadeHistory(sSymbol, dAfter.Date.AddDays(1), MadeEnd, adDate, afOpen, afHigh, afLow, afClose, afVolume)
+            For i As Integer = 0 To adDate.Length - 1
+                If Not oDays.ContainsKey(adDate(i)) Then oDays.Add(adDate(i), New SortedList)
+                Dim oQuote As New QuariVex.CSymbolQuote With {.tSymbol = New QuariVex.TypeSymbol(sSymbol, "US", "", ZenveLor.enuSymbolType.enuSymbolTypeStock)}
+                oQuote.SetQuote(afOpen(i), afHigh(i), afLow(i), afClose(i), afVolume(i))
+                oDays(adDate(i)).Add(sSymbol, oQuote)
+            Next
+        Next
+        dLast = If(oDays.Count > 0, oDays.Keys(oDays.Count - 1), dAfter)
+
+        Dim oWriter As New QuariVex.CFileDatabase
+        Dim asFiles As New List(Of String)
+        For Each oDay As KeyValuePair(Of Date, SortedList) In oDays
+            Dim sQuotes As String = Path.Combine(sFolder, QuariVex.CFileDatabase.DateToQuoteFile(oDay.Key))
+            oWriter.SaveQuotes(sQuotes, QuariVex.modPrilaVikStorage.SymbolTypeToPriceType(ZenveLor.enuSymbolType.enuSymbolTypeStock), False, oDay.Value)
+            asFiles.Add(Path.ChangeExtension(sQuotes, ".zip"))
+            Using oZip As New ZipOutputStream(File.Create(asFiles(asFiles.Count - 1)))
+                Dim abQuotes() As Byte = File.ReadAllBytes(sQuotes)
+                oZip.PutNextEntry(New ZipEntry(Path.GetFileName(sQuotes)))
+                oZip.Write(abQuotes, 0, abQuotes.Length)
+            End Using
+            File.Delete(sQuotes)
+        Next
+        Return asFiles.ToArray()
+    End Function
+
 End Class
 
 Friend Class CDistributionProtocol
     Inherits CProtocolBase
 
     Private mnLastCookie As Integer
+    ''' <summary>The thread the connection's file sends pause on between their packets.</summary>
+    Private ReadOnly moFileSender As New CThread("", "Distribution:SendFile", True)
 
     Public Sub New(ByVal oCommManager As CCommManager)
         MyBase.New(oCommManager, "", "Distribution")
@@ -110,6 +152,8 @@ Friend Class CDistributionProtocol
 
         Do While oConnection.GetInput(oData, True)
             Dim oReply As New CBinaryData
+            Dim asFiles() As String = New String() {}
+            Dim sFolder As String = Nothing
             Select Case oData.Type
                 Case enuDataCommand.enuLogon
                     oReply.Type = enuDataCommand.enuLogon
@@ -165,11 +209,16 @@ Friend Class CDistributionProtocol
                     For f As Integer = 0 To 4 : oReply.SetSingleArray(CByte(8 + f), afQuote(f)) : Next
 
                 Case enuDataCommand.enuDataUpdate, enuDataCommand.enuSubscriptionsUpdate
+                    Dim dLast As Date = oData.GetDate(enuDataUpdate.enuLastCompleteDate)
+                    If oData.Type = enuDataCommand.enuDataUpdate AndAlso oData.GetByte(enuDataUpdate.enuSymbolType) = ZenveLor.enuSymbolType.enuSymbolTypeStock Then
+                        sFolder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "OmniDataServer" & Guid.NewGuid().ToString("N"))).FullName
+                        asFiles = COmniDataServer.MakeQuoteFiles(dLast, sFolder, dLast)
+                    End If
                     oReply.Type = oData.Type
-                    oReply.SetInt(enuDataUpdate.enuNumFiles, 0)
-                    oReply.SetInt(enuDataUpdate.enuNumBytes, 0)
-                    oReply.SetDate(enuDataUpdate.enuLastCompleteDate, COmniDataServer.MadeEnd)
-                    oReply.SetDate(enuDataUpdate.enuLastUpdatedDate, COmniDataServer.MadeEnd)
+                    oReply.SetInt(enuDataUpdate.enuNumFiles, asFiles.Length)
+                    oReply.SetInt(enuDataUpdate.enuNumBytes, CInt(asFiles.Sum(Function(s) New FileInfo(s).Length)))
+                    oReply.SetDate(enuDataUpdate.enuLastCompleteDate, dLast)
+                    oReply.SetDate(enuDataUpdate.enuLastUpdatedDate, dLast)
                     oReply.SetShort(enuDataUpdate.enuNumSubscriptions, 0)
 
                 Case enuDataCommand.enuQuery
@@ -181,6 +230,11 @@ Friend Class CDistributionProtocol
                     oReply = Nothing
             End Select
             If oReply IsNot Nothing Then oConnection.QueueOutput(oReply)
+            ' The update's files follow its reply, in the order the client receives them.
+            For Each sFile As String In asFiles
+                oConnection.SendFile(sFile, True, False, moFileSender)
+            Next
+            If sFolder IsNot Nothing Then Directory.Delete(sFolder, True)
         Loop
     End Sub
 

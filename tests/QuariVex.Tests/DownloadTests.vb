@@ -29,10 +29,11 @@ Public Class DownloadTests
         Dim nNumRec As Integer = oHistory.LoadData("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 10000, Date.MaxValue, _
                                                    enuPeriodicity.enuPeriodDaily, 1, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated, dStartRequested)
 
-        ' The made history: the weekdays of 2023, the first close 20 + 5 sin 0 = 20.
-        Assert.Equal(260, nNumRec)
+        ' The made history: the weekdays of 2023 and of 2024's first two months, the first close
+        ' 20 + 5 sin 0 = 20.
+        Assert.Equal(304, nNumRec)
         Assert.Equal(New Date(2023, 1, 2), adDate(0))
-        Assert.Equal(New Date(2023, 12, 29), adDate(nNumRec - 1))
+        Assert.Equal(New Date(2024, 2, 29), adDate(nNumRec - 1))
         Assert.Equal(20.0F, afClose(0))
     End Sub
 

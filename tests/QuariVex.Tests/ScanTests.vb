@@ -34,7 +34,7 @@ Public Class ScanTests
         Next
         moFolder.InitializeOmniScans()
         ' The symbols database as an OmniData install leaves it: the symbols listed, and the last
-        ' day the user's scans may run on (the end of the made history).
+        ' day the user's scans may run on (the made history's last day of 2023).
         Dim oSymbols As CClientDatabase = modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock)
         For Each sSymbol As String In {"ACME", "BOLT", "CRUX"}
             oSymbols.CheckAddSymbol(New TypeSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock), True, sSymbol & " Corp")
