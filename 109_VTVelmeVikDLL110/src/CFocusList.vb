@@ -15,7 +15,7 @@ Friend Class CFocusList
     Implements IOTDataNotify
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
-    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "Position"}
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "Position", "OVSignal", "OVShares", "OVStrategy", "Comp"}
     Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
 
     Private ReadOnly moMain As CVTMain
@@ -152,11 +152,13 @@ Friend Class CFocusList
         End Get
     End Property
 
-    ''' <summary>A column's value for the symbol: its own fields, or its last daily bar's.</summary>
-    Private Shared Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object
+    ''' <summary>A column's value for the symbol: its own fields, its OmniVest account's, or its last daily bar's.</summary>
+    Private Function Value(ByVal sColumn As String, ByVal tSymbol As tSymbol, ByVal oDP As IOTDP) As Object
         Select Case sColumn
             Case "Name" : Return tSymbol.sName
             Case "Exchange" : Return tSymbol.sExchange
+            Case "OVSignal", "OVShares", "OVStrategy" : Return moMain.OmniVestValue(sColumn, tSymbol.sSymbol)
+            Case "Comp" : Return moMain.LeadingIndicatorValue(tSymbol.sSymbol)
             Case "Position"
                 Dim oPosition As IPosition = CVTMain.OpenPosition(tSymbol.sSymbol)
                 Return If(oPosition Is Nothing, String.Empty, CObj(oPosition.AggregateQuantity))
@@ -179,6 +181,15 @@ Friend Class CFocusList
         End Select
         Return String.Empty
     End Function
+
+    ''' <summary>One column's values anew (the leading indicator's clocks as they arrive).</summary>
+    Friend Sub RefreshColumn(ByVal sColumn As String)
+        If moGrid Is Nothing OrElse Not moGrid.Columns.Contains(sColumn) Then Exit Sub
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            Dim tSymbol As tSymbol
+            If moMain.ResolveSymbol(CStr(oRow.Cells("Symbol").Value), tSymbol) Then oRow.Cells(sColumn).Value = Value(sColumn, tSymbol, Nothing)
+        Next
+    End Sub
 
     ''' <summary>The selected row's symbol (an empty one when none is selected).</summary>
     Friend ReadOnly Property SelectedSymbol() As tSymbol
@@ -226,7 +237,12 @@ Friend Class CFocusList
         Else
             moGrid.CurrentCell = moGrid.Rows(e.RowIndex).Cells(Math.Max(0, e.ColumnIndex))
             CType(goWorld, CWorld).SelectedGroup = If(e.ColumnIndex = 0, CStr(moGrid.Rows(e.RowIndex).Cells("Group").Value), String.Empty)
-            If e.ColumnIndex = 0 OrElse Not moMain.PopupAlerts() Then oPopup.PopupFLMenu()
+            ' The leading indicator's column has the leading indicator's popup.
+            If e.ColumnIndex >= 0 AndAlso moGrid.Columns(e.ColumnIndex).Name = "Comp" Then
+                moMain.PopupLeadingIndicatorMenu()
+            ElseIf e.ColumnIndex = 0 OrElse Not moMain.PopupAlerts() Then
+                oPopup.PopupFLMenu()
+            End If
         End If
     End Sub
 End Class
