@@ -301,17 +301,20 @@ Partial Public Class CVTLaunch
     ''' named in Database\VTWeb.INI), the option chains' and the scans' managers.
     ''' </summary>
     Private Sub StartOmniData()
-        Dim sUser As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "omniData_Username", "")
-        Dim sPassword As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "omniData_Password", "")
-        Dim oDownload As New QuariVex.CEODNSData
-        oDownload.Initialize(sUser, sPassword, 30, 1, 1)
-        goOmniDataDownload = oDownload
-        Dim oBatch As New QuariVex.CBatchDownload
-        oBatch.Initialize(OmniDataPath(), sUser, sPassword, False)
-        goOmniDataBatchDownload = oBatch
+        goOmniDataDownload = New QuariVex.CEODNSData
+        goOmniDataBatchDownload = New QuariVex.CBatchDownload
+        SignInOmniData()
         Dim oMarketScans As New QuariVex.CMarketScansManager
         oMarketScans.Initialize()
         goMarketScans = oMarketScans
+    End Sub
+
+    ''' <summary>The OmniData download objects take the user of the data settings (at the start, and when Edit > Data Settings chooses the batch download).</summary>
+    Friend Sub SignInOmniData()
+        Dim sUser As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "omniData_Username", "")
+        Dim sPassword As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "omniData_Password", "")
+        goOmniDataDownload.Initialize(sUser, sPassword, 30, 1, 1)
+        goOmniDataBatchDownload.Initialize(OmniDataPath(), sUser, sPassword, False)
     End Sub
 
     ''' <summary>The open profile's alerts and watch list, which the alert manager keeps in the profile.</summary>

@@ -1326,6 +1326,7 @@ Partial Public Class CVTMain
         If ShowDialogForm(oForm) = DialogResult.OK Then
             VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
             moLaunch.InitializeStrategyRunner()
+            StartEODUpdate()
         End If
     End Sub
 

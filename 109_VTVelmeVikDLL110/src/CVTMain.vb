@@ -88,6 +88,7 @@ Partial Public Class CVTMain
         ' The main window's panel is window 0; its handle was made before this object existed.
         RegisterMainWindow()
         moUI.EnableTimers(True)
+        StartEODUpdate()
         mbInitialized = True
         ' The charts first: opening them loads their symbols' bars, whose last values the list shows.
         OpenProfileCharts()
@@ -509,19 +510,33 @@ Partial Public Class CVTMain
     End Sub
 
     ''' <summary>
-    ''' Once a day after the market's close (Options: AutoEOD, UpdateEODQuotes minutes after it),
-    ''' the end-of-day data of the profile's symbols is brought up to date.
+    ''' Every so many minutes (Options: AutoEOD, UpdateEODQuotes), as Edit > Data Settings offers it
+    ''' with OmniData's batch download: the batch's daily files of its symbol types (the settings'
+    ''' omniData_cbBatchDownload, -1 for all) are downloaded, then the profile's symbols' data is
+    ''' brought up to date.
     ''' </summary>
     Public Sub tmrEODUpdateTimer() Implements IVTMDIMain.tmrEODUpdateTimer
         If Not goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "AutoEOD", True) Then Exit Sub
-        If mdLastEODUpdate.Date = Today Then Exit Sub
         Dim nMinutes As Integer = goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "UpdateEODQuotes", 5)
-        If goGlobals.OT_Now() < Today.AddHours(16).AddMinutes(nMinutes) Then Exit Sub
+        If Now < mdLastEODUpdate.AddMinutes(nMinutes) Then Exit Sub
         mdLastEODUpdate = Now
+        Dim nType As enuSymbolType = CType(goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_cbBatchDownload", CInt(enuSymbolType.enuSymbolTypeStock)), enuSymbolType)
+        Dim anTypes() As enuSymbolType = If(nType = -1, New enuSymbolType() {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund}, New enuSymbolType() {nType})
+        goOmniDataBatchDownload.DownloadBatch(goMainWindow.Handle, False, anTypes, anTypes.Length, True, True, False, Nothing, Nothing)
         Dim atSymbols() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
             QueueSymbol(atSymbols(nIndex), enuPeriodicity.enuPeriodDaily, 1, enuSymbolCommand.enuSymbolDownloadDataForced)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' The EOD timer runs while the data settings choose OmniData's batch download and its
+    ''' automatic download; the downloads sign in with the settings' user when they change.
+    ''' </summary>
+    Friend Sub StartEODUpdate()
+        Dim bBatch As Boolean = moLaunch.GetDefaultDataSource() = "OmniData"
+        If bBatch AndAlso mbInitialized Then moLaunch.SignInOmniData()
+        moUI.tmrEODUpdateEnabled = bBatch AndAlso goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "AutoEOD", True)
     End Sub
 
     ''' <summary>The running self-test goes on with its next step (the test timer's tag names it).</summary>

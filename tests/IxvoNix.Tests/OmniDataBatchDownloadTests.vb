@@ -1,22 +1,25 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports ZenveLor
 Imports VelnoMex
 Imports QuariVex
 
 ''' <summary>
-''' The OmniData batch download, started as the To Do list's Download Data starts it (the
-''' launcher's goOmniDataBatchDownload, 092's IOmniDataBatchDownload.DownloadBatch for the stocks)
-''' from the download stand-ins, then the data maintenance (044, run by the scheduler with /Silent)
-''' merging the daily quote files it left into the history of the program's OmniData install.
+''' The OmniData batch download as the running program starts it: Edit > Data Settings chooses
+''' OmniData's batch download of the stocks, downloaded automatically, and the main window's EOD
+''' timer downloads the batch from the download stand-ins; then the data maintenance (044, run by
+''' the scheduler with /Silent) merges the daily quote files it left into the history of the
+''' program's OmniData install. Every wait is bounded: a stand-in or the maintenance that does not
+''' answer fails the test instead of holding the run.
 ''' </summary>
 Public Class OmniDataBatchDownloadTests
 
     Private Shared ReadOnly msOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
 
-    ''' <summary>A stand-in of the program folder, left running.</summary>
+    ''' <summary>A stand-in of the program folder, left running once it says it listens.</summary>
     Private Shared Function Start(ByVal sExe As String, ByVal sArgs As String) As Process
         Dim oProcess As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(msOut, sExe) & """ " & sArgs) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        oProcess.StandardOutput.ReadLine()
+        If Not oProcess.StandardOutput.ReadLineAsync().Wait(20000) Then oProcess.Kill()
         Return oProcess
     End Function
 
@@ -37,25 +40,35 @@ Public Class OmniDataBatchDownloadTests
         oStart.EnvironmentVariables("MONO_PATH") = msDir
         oStart.EnvironmentVariables("MONO_IOMAP") = "all"
         Using oProcess As Process = Process.Start(oStart)
-            Assert.True(oProcess.WaitForExit(300000), "The maintenance did not end.")
+            If Not oProcess.WaitForExit(60000) Then oProcess.Kill()
         End Using
         Return File.ReadAllText(Path.Combine(sFolder, "Logs", "OMNIDATA.LOG"))
     End Function
 
     <Fact>
-    Public Sub TheBatchDownloadLeavesTheDailyQuotesThatTheMaintenanceMerges()
+    Public Sub TheBatchDownloadChosenInTheDataSettingsLeavesTheDailyQuotesThatTheMaintenanceMerges()
         Program.Main()
         Dim sOmniData As String = Path.Combine(Path.GetDirectoryName(msDir), "OmniData")
         Dim sQuotes As String = CFileDatabase.GetQuotesPath(sOmniData & "\Updates", "US", enuSymbolType.enuSymbolTypeStock)
         Dim tACME As New TypeSymbol("ACME", "US", "", enuSymbolType.enuSymbolTypeStock)
         Dim oGateway As Process = Start("GatewayServer.exe", "")
         Dim oDistribution As Process = Start("OmniDataServer.exe", "7712")
+        ' The question whether the profile's symbols take the new data source is answered No.
+        Dim oNo As Timer = WhenShown(Function(f) f.GetType().FullName.Contains("MessageBox"), Sub(f) f.Close(), True)
         Try
-            ' The user of the data settings, as the start hands it to the download.
-            CType(goOmniDataBatchDownload, CBatchDownload).Initialize(sOmniData, "trader", "secret", False)
-            Dim anTypes() As enuSymbolType = {enuSymbolType.enuSymbolTypeStock}
-            Dim abSymbolsDBUpdated() As Boolean = Nothing, abFieldsListUpdated() As Boolean = Nothing
-            Assert.True(goOmniDataBatchDownload.DownloadBatch(Program.Main().Handle.ToInt32, False, anTypes, 1, True, True, False, abSymbolsDBUpdated, abFieldsListUpdated), LoggedErrors())
+            ChooseWithDialog(Of CyraLia.frmDataSettings)(Item("mnuEditDataSettings"), Sub(f)
+                                                                                          CType(Ctl(f, "cmbDataServices"), ComboBox).Text = "OmniData"
+                                                                                          CType(Ctl(f, "optOmnidataEOD"), RadioButton).PerformClick()
+                                                                                          CType(Ctl(f, "cmbBatchSymbolTypes"), ComboBox).Text = "Stocks"
+                                                                                          CType(Ctl(f, "chkDownloadEOD"), CheckBox).Checked = True
+                                                                                          Ctl(f, "txtUsername").Text = "trader"
+                                                                                          Ctl(f, "txtPassword").Text = "secret"
+                                                                                          CType(Ctl(f, "cmdOk"), Button).PerformClick()
+                                                                                      End Sub)
+            Assert.True(Program.Main().tmrEODUpdate.Enabled)
+            ' The timer's tick as mdiMain hands it on; the symbols it queues then run.
+            CType(Converted(), IVTMDIMain).tmrEODUpdateTimer()
+            goOTProcessCallback.ProcessCommands(False, True)
 
             ' The install's history ends on 2023-12-29: a quote file for each weekday after it up to
             ' the made history's end, left for the maintenance (fewer than the download merges itself).
@@ -71,24 +84,27 @@ Public Class OmniDataBatchDownloadTests
             Assert.Contains("Stocks: Updating the history database...", sLog)
             Assert.Contains("Data Maintenance Process done: No errors.", sLog)
             Assert.Empty(Directory.GetFiles(sQuotes, "*.quo"))
-            ' The days are appended to the updates' history, which the OmniData provider joins to the
-            ' install's (ACME.his, 2023) as a chart reads it.
-            Dim atMerged() As TypeBar = Nothing, nMerged As Integer
-            Assert.True(goDBUpdates.LoadHistory(tACME, atMerged, nMerged))
-            Assert.Equal(44, nMerged)
-            Assert.Equal(#2/29/2024#, atMerged(43).dDate)
-            Assert.Equal(oLastQuote.tQuote.fClose, atMerged(43).tQuote.fClose)
+            ' The OmniData provider joins the install's history (ACME.his, 2023) and the updates' as
+            ' a chart reads them.
             Dim adDate() As Date = Nothing, afOpen() As Single = Nothing, afHigh() As Single = Nothing, afLow() As Single = Nothing, afClose() As Single = Nothing
             Dim afVolume() As Single = Nothing, afOpenInt() As Single = Nothing, dLastUpdated As Date, dStartRequested As Date
             Dim nRead As Integer = CType(New CLSNSData, INSLoadSave).LoadData("ACME", "US", "", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 10000, Date.MaxValue, _
                                                                            enuPeriodicity.enuPeriodDaily, 1, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated, dStartRequested)
             Assert.Equal(260 + 44, nRead)
             Assert.Equal(#12/29/2023#, adDate(259))
+            Assert.Equal(#2/29/2024#, adDate(nRead - 1))
             Assert.Equal(oLastQuote.tQuote.fClose, afClose(nRead - 1))
         Finally
+            oNo.Dispose()
             oDistribution.Kill()
             oGateway.Kill()
-            CType(goOmniDataBatchDownload, CBatchDownload).Initialize(sOmniData, "", "", False)
+            ' The settings of a new installation again: no service, no user, the timer off.
+            Program.Main().tmrEODUpdate.Enabled = False
+            goGlobals.goIni.SaveData("Data Settings", "RTService", "None")
+            goGlobals.goIni.SaveData("Data Settings", "omniData_Username", "")
+            goGlobals.goIni.SaveData("Data Settings", "omniData_Password", "")
+            goOmniDataDownload.Initialize("", "", 30, 1, 1)
+            goOmniDataBatchDownload.Initialize(sOmniData, "", "", False)
         End Try
     End Sub
 
