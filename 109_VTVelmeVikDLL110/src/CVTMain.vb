@@ -513,7 +513,7 @@ Partial Public Class CVTMain
     ''' Every so many minutes (Options: AutoEOD, UpdateEODQuotes), as Edit > Data Settings offers it
     ''' with OmniData's batch download: the batch's daily files of its symbol types (the settings'
     ''' omniData_cbBatchDownload, -1 for all) are downloaded, then the profile's symbols' data is
-    ''' brought up to date.
+    ''' reloaded from them.
     ''' </summary>
     Public Sub tmrEODUpdateTimer() Implements IVTMDIMain.tmrEODUpdateTimer
         If Not goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "AutoEOD", True) Then Exit Sub
@@ -523,10 +523,7 @@ Partial Public Class CVTMain
         Dim nType As enuSymbolType = CType(goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_DATA, "omniData_cbBatchDownload", CInt(enuSymbolType.enuSymbolTypeStock)), enuSymbolType)
         Dim anTypes() As enuSymbolType = If(nType = -1, New enuSymbolType() {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund}, New enuSymbolType() {nType})
         goOmniDataBatchDownload.DownloadBatch(goMainWindow.Handle, False, anTypes, anTypes.Length, True, True, False, Nothing, Nothing)
-        Dim atSymbols() As tSymbol = Nothing
-        For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
-            QueueSymbol(atSymbols(nIndex), enuPeriodicity.enuPeriodDaily, 1, enuSymbolCommand.enuSymbolDownloadDataForced)
-        Next
+        modMain.goDataServer.ReloadAllData(False, False)
     End Sub
 
     ''' <summary>

@@ -66,9 +66,9 @@ Public Class OmniDataBatchDownloadTests
                                                                                           CType(Ctl(f, "cmdOk"), Button).PerformClick()
                                                                                       End Sub)
             Assert.True(Program.Main().tmrEODUpdate.Enabled)
-            ' The timer's tick as mdiMain hands it on; the symbols it queues then run.
+            ' The timer's tick as mdiMain hands it on; the reloads it queues then run.
             CType(Converted(), IVTMDIMain).tmrEODUpdateTimer()
-            goOTProcessCallback.ProcessCommands(False, True)
+            goOTProcessCallback.ProcessCommands(True, False)
 
             ' The install's history ends on 2023-12-29: a quote file for each weekday after it up to
             ' the made history's end, left for the maintenance (fewer than the download merges itself).
