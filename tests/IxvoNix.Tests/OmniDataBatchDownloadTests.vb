@@ -51,12 +51,17 @@ Public Class OmniDataBatchDownloadTests
         Dim sOmniData As String = Path.Combine(Path.GetDirectoryName(msDir), "OmniData")
         Dim sQuotes As String = CFileDatabase.GetQuotesPath(sOmniData & "\Updates", "US", enuSymbolType.enuSymbolTypeStock)
         Dim tACME As New TypeSymbol("ACME", "US", "", enuSymbolType.enuSymbolTypeStock)
+        ' The data settings as the other tests left them, given back at the end.
+        Dim sService As String = goGlobals.goIni.LoadData("Data Settings", "RTService", "")
+        Dim bBatch As Boolean = goGlobals.goIni.LoadData("Data Settings", "RTService_BatchDownload", False)
+        Dim sUser As String = goGlobals.goIni.LoadData("Data Settings", "omniData_Username", "")
+        Dim sPassword As String = goGlobals.goIni.LoadData("Data Settings", "omniData_Password", "")
         Dim oGateway As Process = Start("GatewayServer.exe", "")
         Dim oDistribution As Process = Start("OmniDataServer.exe", "7712")
         ' The question whether the profile's symbols take the new data source is answered No.
         Dim oNo As Timer = WhenShown(Function(f) f.GetType().FullName.Contains("MessageBox"), Sub(f) f.Close(), True)
         Try
-            ChooseWithDialog(Of CyraLia.frmDataSettings)(Item("mnuEditDataSettings"), Sub(f)
+            Dim oSettings As Form = ChooseWithDialog(Of CyraLia.frmDataSettings)(Item("mnuEditDataSettings"), Sub(f)
                                                                                           CType(Ctl(f, "cmbDataServices"), ComboBox).Text = "OmniData"
                                                                                           CType(Ctl(f, "optOmnidataEOD"), RadioButton).PerformClick()
                                                                                           CType(Ctl(f, "cmbBatchSymbolTypes"), ComboBox).Text = "Stocks"
@@ -65,6 +70,8 @@ Public Class OmniDataBatchDownloadTests
                                                                                           Ctl(f, "txtPassword").Text = "secret"
                                                                                           CType(Ctl(f, "cmdOk"), Button).PerformClick()
                                                                                       End Sub)
+            ' (Disposed here, with the main window it belongs to, rather than by the finalizer.)
+            oSettings.Dispose()
             Assert.True(Program.Main().tmrEODUpdate.Enabled)
             ' The timer's tick as mdiMain hands it on; the reloads it queues then run.
             CType(Converted(), IVTMDIMain).tmrEODUpdateTimer()
@@ -98,13 +105,14 @@ Public Class OmniDataBatchDownloadTests
             oNo.Dispose()
             oDistribution.Kill()
             oGateway.Kill()
-            ' The settings of a new installation again: no service, no user, the timer off.
             Program.Main().tmrEODUpdate.Enabled = False
-            goGlobals.goIni.SaveData("Data Settings", "RTService", "None")
-            goGlobals.goIni.SaveData("Data Settings", "omniData_Username", "")
-            goGlobals.goIni.SaveData("Data Settings", "omniData_Password", "")
-            goOmniDataDownload.Initialize("", "", 30, 1, 1)
-            goOmniDataBatchDownload.Initialize(sOmniData, "", "", False)
+            goGlobals.goIni.SaveData("Data Settings", "RTService", sService)
+            goGlobals.goIni.SaveData("Data Settings", "RTService_BatchDownload", bBatch)
+            goGlobals.goIni.SaveData("Data Settings", "omniData_Username", sUser)
+            goGlobals.goIni.SaveData("Data Settings", "omniData_Password", sPassword)
+            goOmniDataDownload.Initialize(sUser, sPassword, 30, 1, 1)
+            goOmniDataBatchDownload.Initialize(sOmniData, sUser, sPassword, False)
+            VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
         End Try
     End Sub
 
