@@ -1328,6 +1328,9 @@ Partial Public Class CVTMain
             moLaunch.InitializeStrategyRunner()
             StartEODUpdate()
         End If
+        ' Disposed while its owner, the main window, stands (Mono's finalizer otherwise lays out the
+        ' disposed main window at the end and fails).
+        oForm.Dispose()
     End Sub
 
     ''' <summary>

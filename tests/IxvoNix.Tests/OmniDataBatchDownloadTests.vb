@@ -61,7 +61,7 @@ Public Class OmniDataBatchDownloadTests
         ' The question whether the profile's symbols take the new data source is answered No.
         Dim oNo As Timer = WhenShown(Function(f) f.GetType().FullName.Contains("MessageBox"), Sub(f) f.Close(), True)
         Try
-            Dim oSettings As Form = ChooseWithDialog(Of CyraLia.frmDataSettings)(Item("mnuEditDataSettings"), Sub(f)
+            ChooseWithDialog(Of CyraLia.frmDataSettings)(Item("mnuEditDataSettings"), Sub(f)
                                                                                           CType(Ctl(f, "cmbDataServices"), ComboBox).Text = "OmniData"
                                                                                           CType(Ctl(f, "optOmnidataEOD"), RadioButton).PerformClick()
                                                                                           CType(Ctl(f, "cmbBatchSymbolTypes"), ComboBox).Text = "Stocks"
@@ -70,8 +70,6 @@ Public Class OmniDataBatchDownloadTests
                                                                                           Ctl(f, "txtPassword").Text = "secret"
                                                                                           CType(Ctl(f, "cmdOk"), Button).PerformClick()
                                                                                       End Sub)
-            ' (Disposed here, with the main window it belongs to, rather than by the finalizer.)
-            oSettings.Dispose()
             Assert.True(Program.Main().tmrEODUpdate.Enabled)
             ' The timer's tick as mdiMain hands it on; the reloads it queues then run.
             CType(Converted(), IVTMDIMain).tmrEODUpdateTimer()
