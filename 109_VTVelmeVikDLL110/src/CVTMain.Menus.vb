@@ -1372,7 +1372,11 @@ Partial Public Class CVTMain
         If ShowDialogForm(oForm) = DialogResult.OK Then
             VTProcess110.modMain.goDataServer.InitializeDataFeedSettings()
             moLaunch.InitializeStrategyRunner()
+            StartEODUpdate()
         End If
+        ' Disposed while its owner, the main window, stands (Mono's finalizer otherwise lays out the
+        ' disposed main window at the end and fails).
+        oForm.Dispose()
     End Sub
 
     ''' <summary>
