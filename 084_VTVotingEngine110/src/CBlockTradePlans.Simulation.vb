@@ -179,7 +179,7 @@ Partial Public Class CBlockTradePlans
 
             AppendOrder(oData.oStrategyOrder, oPos, oCondition, fQuantity, dStop, dLimit, CSng(dFill), nRec, _
                         oData.oDP.Date(nRec), oData.oOTDP.ArrTBO(nRec), oData.oTradePlan.CurrentStep, oPos.nLegID, _
-                        oData.sCondition, oData.tCommissions, bOpening, oData.oDP.Close(nRec), oData.nNumPlanOrders)
+                        If(oData.sCondition, String.Empty), oData.tCommissions, bOpening, oData.oDP.Close(nRec), oData.nNumPlanOrders)
 
             oPos.fPrevOrderPrice = oPos.fLastOrderPrice
             oPos.fLastOrderPrice = CSng(dFill)

@@ -23,8 +23,8 @@ Public Class CTradeCondition
     Public Property AdjustedOffset As Double Implements ITradeCondition.AdjustedOffset
     Public Property ModifiedEntry As Double Implements ITradeCondition.ModifiedEntry
     Public Property PriorModifiedEntry As Double Implements ITradeCondition.PriorModifiedEntry
-    ''' <summary>The step to go to once the condition is met; -1 ends the plan.</summary>
-    Public Property NextStep As Integer = -1 Implements ITradeCondition.NextStep
+    ''' <summary>The later step to go to once the condition is met; 0 ends the plan (as 084's trade plan block reads it).</summary>
+    Public Property NextStep As Integer Implements ITradeCondition.NextStep
     Public Property VBARule As String = "" Implements ITradeCondition.VBARule
     Public Property StopAlwaysActive As Boolean Implements ITradeCondition.StopAlwaysActive
     Public Property SimBasedTesting As Boolean Implements ITradeCondition.SimBasedTesting
@@ -310,7 +310,7 @@ Public Class CTradeCondition
             sError = TL("Step %1: condition %2 has no stop.", CStr(nCurrentStep + 1), CStr(nCurrentCondition + 1))
             Return False
         End If
-        If NextStep >= nTotalSteps OrElse NextStep < -1 Then
+        If NextStep >= nTotalSteps OrElse NextStep < 0 Then
             sError = TL("Step %1: condition %2 goes to a step that does not exist.", CStr(nCurrentStep + 1), CStr(nCurrentCondition + 1))
             Return False
         End If

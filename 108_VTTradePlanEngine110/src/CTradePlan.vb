@@ -172,7 +172,7 @@ Public Class CTradePlan
     Public Sub InsertTradeStep(ByVal nIndex As Integer, ByVal oNewStep As ITradeStep) Implements ITradePlan.InsertTradeStep
         For Each oStep As ITradeStep In mcolSteps
             For Each oCondition As ITradeCondition In oStep.Conditions
-                If oCondition.NextStep >= nIndex Then oCondition.NextStep += 1
+                If oCondition.NextStep > 0 AndAlso oCondition.NextStep >= nIndex Then oCondition.NextStep += 1
             Next
         Next
         mcolSteps.Insert(nIndex, oNewStep)
@@ -185,7 +185,7 @@ Public Class CTradePlan
         For Each oStep As ITradeStep In mcolSteps
             For Each oCondition As ITradeCondition In oStep.Conditions
                 If oCondition.NextStep = nIndex Then
-                    oCondition.NextStep = -1
+                    oCondition.NextStep = 0
                 ElseIf oCondition.NextStep > nIndex Then
                     oCondition.NextStep -= 1
                 End If

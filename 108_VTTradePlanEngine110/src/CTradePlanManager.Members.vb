@@ -678,7 +678,7 @@ Partial Public Class CTradePlanManager
             .LimitOffsetDirection = If(oOrder.dLimitPrice >= dPrice, IOrder.enuOffsetDirection.enuAboveClose, IOrder.enuOffsetDirection.enuBelowClose)
         End With
         oCondition.NextStep = oPlan.CurrentStep + 1
-        If oCondition.NextStep >= oPlan.Steps.Count Then oCondition.NextStep = -1
+        If oCondition.NextStep >= oPlan.Steps.Count Then oCondition.NextStep = 0
         oPlan.Steps(oPlan.CurrentStep).Conditions.Add(oCondition)
         ProcessPlan(oPlan, dPrice)
         Return True

@@ -464,7 +464,7 @@ Partial Public Class CTradePlanManager
         oStep.Completed = True
         oStep.CompletedDate = Now
         oPlan.PreviousStep = oPlan.CurrentStep
-        If oCondition.NextStep < 0 OrElse oCondition.NextStep >= oPlan.Steps.Count Then
+        If oCondition.NextStep <= 0 OrElse oCondition.NextStep >= oPlan.Steps.Count Then
             oPlan.Completed = True
             oPlan.CompletedDate = Now
         Else

@@ -145,7 +145,7 @@ Friend Class frmTradePlanEditor
                 asConditions.Add(oCondition.ConditionSummary)
             Next
             lstSteps.Items.Add(StepText(nStep) & ": " & String.Join(", ", asConditions))
-            cboNextStep.Items.Add(StepText(nStep))
+            If nStep > 0 Then cboNextStep.Items.Add(StepText(nStep))
         Next
         mbFilling = False
         If lstSteps.Items.Count > 0 Then
@@ -182,7 +182,7 @@ Friend Class frmTradePlanEditor
         Dim oStep As New CTradeStep
         If oPlan.Steps.Count > 0 Then
             For Each oCondition As ITradeCondition In oPlan.Steps(oPlan.Steps.Count - 1).Conditions
-                If oCondition.NextStep < 0 Then oCondition.NextStep = oPlan.Steps.Count
+                If oCondition.NextStep = 0 Then oCondition.NextStep = oPlan.Steps.Count
             Next
         End If
         oStep.Conditions.Add(NewOrderCondition(If(oPlan.Steps.Count = 0, EntryAction(), ExitAction())))
@@ -225,7 +225,7 @@ Friend Class frmTradePlanEditor
 
 #Region "Conditions"
     Private Function ConditionText(ByVal oCondition As ITradeCondition) As String
-        Return oCondition.ConditionSummary & " -> " & StepText(oCondition.NextStep)
+        Return oCondition.ConditionSummary & " -> " & StepText(If(oCondition.NextStep > 0, oCondition.NextStep, -1))
     End Function
 
     Private Sub FillConditions(ByVal nSelect As Integer)
@@ -263,7 +263,7 @@ Friend Class frmTradePlanEditor
                     grdStopParams.Rows.Add(oCondition.StopInfo.asParamNames(nIndex), oCondition.StopInfo.afParamValues(nIndex))
                 Next
             End If
-            cboNextStep.SelectedIndex = Math.Min(oCondition.NextStep + 1, cboNextStep.Items.Count - 1)
+            cboNextStep.SelectedIndex = Math.Min(oCondition.NextStep, cboNextStep.Items.Count - 1)
         End If
         For Each oControl As Control In New Control() {cboConditionType, cboNextStep, cmdRemoveCondition}
             oControl.Enabled = oCondition IsNot Nothing
@@ -335,7 +335,7 @@ Friend Class frmTradePlanEditor
     Private Sub cboNextStep_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboNextStep.SelectedIndexChanged
         Dim oCondition As ITradeCondition = CurrentCondition()
         If mbFilling OrElse oCondition Is Nothing Then Exit Sub
-        oCondition.NextStep = cboNextStep.SelectedIndex - 1
+        oCondition.NextStep = cboNextStep.SelectedIndex
         RefreshConditionText()
     End Sub
 #End Region

@@ -269,7 +269,8 @@ Partial Public Class CVTLaunch
         goVote = New VTVotingEngine110.CStrategyManager
         moIDE.AddVBAScriptNotification(CType(goVote, IOTVBAScriptNotify))
         goProfile.LoadPeriods(True)
-        goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
+        ' At the start the strategies load once the brokerage's trade plan managers are set (StartBrokerage).
+        If Not goBrokerManager Is Nothing Then goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
         ' The profile's market date (a fixed one for a replayed or made market) is the program's
         ' clock; the profile reads its settings on first asking for its mode.
         goTradePeriodMgr.FixedMarketDate = goProfile.FixedMarketDate
@@ -350,6 +351,7 @@ Partial Public Class CVTLaunch
         ' The voting engine's trade plan and fulcrum blocks work through the brokerage's managers.
         moVotingEngineLib.SetTradePlanManager(oBrokerManager.GlobalTradePlanManager)
         moVotingEngineLib.SetFulcrumManager(oBrokerManager.GlobalFulcrumManager)
+        goVote.LoadStrategies(goProfile.ProfileDatabase, goProfile.ProfileMode, Nothing, False)
     End Sub
 
     ''' <summary>The command line the program was started with.</summary>

@@ -4,7 +4,8 @@
 -- loader) in the group Made. It is
 -- an end-of-day profile: its charts load the stored daily bars, with no live feed to wait for. Each
 -- bar carries the time of its session's open (09:30 New York), the time of the program's daily bars.
--- Its one strategy, Example (Strategies\Example.ots, made from ExampleStrategy.sql), is enabled,
+-- Its strategies, Example (Strategies\Example.ots, made from ExampleStrategy.sql) and Plans (the same
+-- with a Trade Plans block, Strategies\Plans.ots, ExampleStrategy.sql then ExamplePlans.sql), are enabled,
 -- and its analysis keeps the strategies' orders for the reports (an end-of-day profile's default
 -- is not to).
 BEGIN;
@@ -15,6 +16,7 @@ INSERT INTO [Ini] ([Section], [Item], [Type], [DataString]) VALUES ('Description
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Time Periods', 'FixedMarketDate', 1, -1);
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataDate]) VALUES ('Time Periods', 'MarketDate', 2, '2023-12-29 16:00:00');
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Strategies', 'Example', 1, -1);
+INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Strategies', 'Plans', 1, -1);
 INSERT INTO [Ini] ([Section], [Item], [Type], [DataBoolean]) VALUES ('Analysis', 'EnableDataForReports', 1, -1);
 
 INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath]) VALUES ('ACME', 'US', 'NASDAQ', 'NASDAQ', 1, 'Acme Made Industries', 'Made', 0, 'CSV', 'Data\ACME.csv');

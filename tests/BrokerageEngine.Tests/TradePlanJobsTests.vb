@@ -97,7 +97,7 @@ Public Class TradePlanJobsTests
         Assert.Equal({IOrder.enuOrderType.enuStopMarket, IOrder.enuOrderType.enuLimit}, {oStop.OrderType, oLimit.OrderType})
         Assert.Equal({IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuSell}, {oStop.OrderAction, oLimit.OrderAction})
         Assert.Equal({5.0, 10.0}, {oStop.StopOffset, oLimit.LimitOffset})
-        Assert.Equal({-1, -1}, {oPlan.Steps(1).Conditions(0).NextStep, oPlan.Steps(1).Conditions(1).NextStep})
+        Assert.Equal({0, 0}, {oPlan.Steps(1).Conditions(0).NextStep, oPlan.Steps(1).Conditions(1).NextStep})
 
         ' View > Quick Trade with the template chosen buys 100: the plan's entry.
         oPlans.ShowQuickTrade(oChart)
