@@ -68,7 +68,8 @@ Public Class CContextMenu
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mcolItems.Clear()
-        If Not moStrip Is Nothing Then moStrip.Dispose()
+        ' Closed first, with its open submenus (a submenu painted after its strip was disposed failed).
+        If Not moStrip Is Nothing Then moStrip.Close() : moStrip.Dispose()
         moStrip = Nothing
     End Sub
 
