@@ -29,10 +29,16 @@ Public Class CDrawText
             moSettings.lColor = moPCD.Palette(enuPCDPalette.enuPalGraphText)
             moSettings.nPeriod = moDP.Periodicity
             moSettings.nCompression = moDP.Compression
-        ElseIf moSettings.dX1 <> Date.FromOADate(0) Then
-            mfX1 = ConvertDateToTBO(moSettings.dX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-            mfY1 = moSettings.fY1
+        Else
+            PlaceAtSettings()
         End If
+    End Sub
+
+    ''' <summary>A placed text stands at its settings' date and price (on the chart's data).</summary>
+    Private Sub PlaceAtSettings()
+        If Not mbRealText OrElse moDP Is Nothing OrElse moSettings.dX1 = Date.FromOADate(0) Then Exit Sub
+        mfX1 = ConvertDateToTBO(moSettings.dX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
+        mfY1 = moSettings.fY1
     End Sub
 
     Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
@@ -185,10 +191,7 @@ Public Class CDrawText
     Public Overrides Sub SetSettings(ByVal oValue() As Byte)
         moSettings.LoadFromBinary(oValue)
         mbRealText = moSettings.nRealLine <> 0
-        If mbRealText AndAlso Not moDP Is Nothing AndAlso moSettings.dX1 <> Date.FromOADate(0) Then
-            mfX1 = ConvertDateToTBO(moSettings.dX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
-            mfY1 = moSettings.fY1
-        End If
+        PlaceAtSettings()
     End Sub
 
     Public Overrides Function GetTag() As Object

@@ -211,9 +211,7 @@ Public Class CTesting
             'Now restore the template and the default one (also when a check stopped the test)
             If Not oTemplateBefore Is Nothing Then
                 goChartTemplateMgr.DefaultTemplate = sDefaultBefore
-                goChartTemplateMgr.GetTemplate(sTemplate, False).Load(oTemplateBefore)
-                goChartTemplateMgr.GetTemplate(sTemplate, False).Save()
-                goChartTemplateMgr.GetTemplate(sTemplate, False).Refresh()
+                RestoreTemplate(goChartTemplateMgr.GetTemplate(sTemplate, False), oTemplateBefore)
             End If
         End Try
     End Sub
@@ -277,12 +275,15 @@ Public Class CTesting
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
-            If Not oTemplateBefore Is Nothing Then
-                oTemplate.Load(oTemplateBefore)
-                oTemplate.Save()
-                oTemplate.Refresh()
-            End If
+            If Not oTemplateBefore Is Nothing Then RestoreTemplate(oTemplate, oTemplateBefore)
         End Try
+    End Sub
+
+    ''' <summary>The template as it was before a test (its saved copy), kept in its file and shown again.</summary>
+    Private Shared Sub RestoreTemplate(ByVal oTemplate As CChartTemplate, ByVal oSaved As CIni)
+        oTemplate.Load(oSaved)
+        oTemplate.Save()
+        oTemplate.Refresh()
     End Sub
 
     Private Sub TestChartOptionsControl(ByVal bErrorOnFailure As Boolean, ByRef lNumTests As Integer, ByRef lNumFailed As Integer, ByVal sTemplate As String, ByVal sKey As String, ByVal asIgnoreList() As String, ByVal bShowAllTabs As Boolean, ByVal nCount As Integer, ByVal funcSetValue As DelegateSetValueFunc, ByVal funcCompareValue As DelegateCompareValueFunc, ByVal nType As enuPlotType, ByRef oFrm As frmChartOptions, ByRef oControl As Control)
