@@ -44,7 +44,7 @@ Public Class ChartPriceAlertTests
             ' Add Alert...: the last trade at or above a cent under the last price, on the daily bars.
             Dim fLimit As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast) - 0.01)
             WhenShown(Function(f) f.GetType().Name = "frmEditAlert", Sub(f)
-                                                                            Field(f, "txtLimit").Text = fLimit.ToString()
+                                                                            Field(f, "txtLimit").Text = fLimit.ToString("R")
                                                                             CType(Field(f, "cmbPC"), ComboBox).SelectedIndex = CType(Field(f, "cmbPC"), ComboBox).Items.Count - 1
                                                                             CType(f.AcceptButton, Button).PerformClick()
                                                                         End Sub)
@@ -72,7 +72,7 @@ Public Class ChartPriceAlertTests
             Assert.True(Program.Main().mnuPopupAlerts.Visible)
             Program.Main().mnuPopupAlerts.Close()
             ChooseWithDialog(Of Form)(Item("mnuPopupAlertsEdit"), Sub(f)
-                                                                      Field(f, "txtLimit").Text = (fLimit + 100).ToString()
+                                                                      Field(f, "txtLimit").Text = (fLimit + 100).ToString("R")
                                                                       CType(f.AcceptButton, Button).PerformClick()
                                                                   End Sub)
             Assert.Equal(fLimit + 100, oAlert.Limit)
