@@ -32,7 +32,12 @@ Public Class CWebComm
     Private Const INI_ITEM_WEB_SERVICE As String = "OTWebService"
 
     Public Sub New()
+        ' Under Mono the web service client puts System.Web's configuration in place of the
+        ' program's own (App.config: its appSettings and the broker endpoints); the program's stays.
+        Dim oConfigSystem As Reflection.FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim oProgramConfig As Object = If(oConfigSystem Is Nothing, Nothing, oConfigSystem.GetValue(Nothing))
         moOTWebService = New OTWebService.OTWebService
+        If Not oProgramConfig Is Nothing Then oConfigSystem.SetValue(Nothing, oProgramConfig)
         moOTWebService.Url = CIni.LoadStringFromIni(modAppUtils.AppPath & "\Database\VTWeb.INI", INI_SECTION_URLS, INI_ITEM_WEB_SERVICE, moOTWebService.Url)
     End Sub
 

@@ -20,6 +20,19 @@ Public Class StartTests
         Assert.Equal(New String() {"ACME", "BOLT"}, masStartSymbols)
     End Sub
 
+    ''' <summary>
+    ''' The program's own settings (App.config) are still read after the start has made the web
+    ''' service client: the Elite broker's endpoint, the tests' listening address.
+    ''' </summary>
+    <Fact>
+    Public Sub TheProgramsSettingsAreReadAfterTheStart()
+        Program.Main()
+        Dim oClients As ServiceModel.Configuration.ClientSection = CType(Configuration.ConfigurationManager.GetSection("system.serviceModel/client"), ServiceModel.Configuration.ClientSection)
+
+        Assert.Contains("SWLiveEliteBrokerTcp", oClients.Endpoints.Cast(Of ServiceModel.Configuration.ChannelEndpointElement)().Select(Function(o) o.Name))
+        Assert.Equal("127.0.0.1", ObviRia.CAppConfig.GetString("appSettings", "ListenHost", ""))
+    End Sub
+
     <Fact>
     Public Sub TheProfilesSymbolIsChartedInAWindowOfItsOwn()
         Program.Main()
