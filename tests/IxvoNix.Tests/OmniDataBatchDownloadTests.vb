@@ -52,7 +52,7 @@ Public Class OmniDataBatchDownloadTests
         Dim sQuotes As String = CFileDatabase.GetQuotesPath(sOmniData & "\Updates", "US", enuSymbolType.enuSymbolTypeStock)
         Dim tACME As New TypeSymbol("ACME", "US", "", enuSymbolType.enuSymbolTypeStock)
         ' The data settings as the other tests left them, given back at the end.
-        Dim sService As String = goGlobals.goIni.LoadData("Data Settings", "RTService", "")
+        Dim sService As String = goGlobals.goIni.LoadData("Data Settings", "RTService", "None")
         Dim bBatch As Boolean = goGlobals.goIni.LoadData("Data Settings", "RTService_BatchDownload", False)
         Dim sUser As String = goGlobals.goIni.LoadData("Data Settings", "omniData_Username", "")
         Dim sPassword As String = goGlobals.goIni.LoadData("Data Settings", "omniData_Password", "")
