@@ -21,7 +21,7 @@ Public Class CEasySetup
     ''' <summary>
     ''' Keys are column ordinals, kept in ascending order, and every value is a CEasySetupColumn.
     ''' </summary>
-    Private mcolColumns As SortedList(Of Integer, IEasySetupColumn)
+    Private mcolColumns As New SortedList(Of Integer, IEasySetupColumn)
 
 #Region "IDisposable Support"
     Public Sub Dispose() Implements IDisposable.Dispose

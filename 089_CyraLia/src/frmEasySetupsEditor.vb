@@ -130,10 +130,16 @@ Public Class frmEasySetupsEditor
         cmdDelete.Enabled = bSelected AndAlso Not oSetup.SetupReadOnly
         cmdDuplicate.Enabled = bSelected
         If Not bSelected Then Exit Sub
+        Dim aoPeriods() As VelnoMex.CPeriod = Nothing
+        goGlobals.Utility.LoadPCs(aoPeriods)
         For Each oColumn As IEasySetupColumn In oSetup.Columns
-            Dim nPeriodicity As enuPeriodicity, nCompression As Short
+            ' A column's timeframe is one of the profile's timeframes (its index), or one relative to the chart's (CURRENT_TIMEFRAME and below).
             Dim sTimeframe As String = CStr(oColumn.Timeframe)
-            If moSetups.DecodeTimeframe(CStr(oColumn.Timeframe), nPeriodicity, nCompression) Then sTimeframe = nCompression & " " & [Enum].GetName(GetType(enuPeriodicity), nPeriodicity)
+            If oColumn.Timeframe < 0 Then
+                sTimeframe = TL("Current timeframe") & If(oColumn.Timeframe = CEasySetupManager.CURRENT_TIMEFRAME, "", " " & (oColumn.Timeframe - CEasySetupManager.CURRENT_TIMEFRAME).ToString("+0;-0"))
+            ElseIf oColumn.Timeframe < aoPeriods.Length Then
+                sTimeframe = aoPeriods(oColumn.Timeframe).DescriptionTL
+            End If
             lstColumns.Items.Add(TL("Column %1", CStr(oColumn.Ordinal + 1)) & ": " & sTimeframe)
         Next
     End Sub
