@@ -15,7 +15,7 @@ Friend Class CFocusList
     Implements IOTDataNotify
 
     ''' <summary>The columns the list can show, with the bar field each reads (Nothing: the symbol's own).</summary>
-    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "Position", "OVSignal", "OVShares", "OVStrategy", "Comp"}
+    Private Shared ReadOnly masColumns() As String = {"Name", "Exchange", "Close", "Open", "High", "Low", "Volume", "Net", "NetPct", "PrevClose", "52High", "52Low", "Bars", "LastPrice", "Position", "OVSignal", "OVShares", "OVStrategy", "Comp", "Setup"}
     Private Shared ReadOnly masDefaultColumns() As String = {"Name", "Exchange", "Close", "Net", "NetPct", "Volume"}
 
     Private ReadOnly moMain As CVTMain
@@ -54,6 +54,8 @@ Friend Class CFocusList
         oGrid.Visible = CType(moMain.Launch, IOTProcessCallback).FLVisible
         If Not oGrid.Visible Then Exit Sub
         Dim colColumns As List(Of String) = masColumns.Where(Function(s) goProfileIni.LoadData("Columns", s, IsDefaultColumn(s))).ToList()
+        ' The analyses work out the easy setups' squares only while the list shows them.
+        goGlobals.SetupColumnPresent = colColumns.Contains("Setup")
         oGrid.Columns.Clear()
         oGrid.Rows.Clear()
         oGrid.Columns.Add("Group", TL("Group"))
@@ -72,6 +74,7 @@ Friend Class CFocusList
             Dim aoValues As New List(Of Object) From {tSymbol.sGroup, tSymbol.sSymbol}
             colListed.Add(tSymbol.sSymbol)
             Dim oDP As IOTDP = DailyBars(tSymbol)
+            If goGlobals.SetupColumnPresent Then moMain.QueueSymbol(tSymbol, goGlobals.MainPeriodicity, goGlobals.MainCompression, enuSymbolCommand.enuSymbolCalculateEasyColumns)
             For Each sColumn As String In colColumns
                 aoValues.Add(Value(sColumn, tSymbol, oDP))
             Next
@@ -186,6 +189,7 @@ Friend Class CFocusList
             Case "Exchange" : Return tSymbol.sExchange
             Case "OVSignal", "OVShares", "OVStrategy" : Return moMain.OmniVestValue(sColumn, tSymbol.sSymbol)
             Case "Comp" : Return moMain.LeadingIndicatorValue(tSymbol.sSymbol)
+            Case "Setup" : Return moMain.SetupData(tSymbol.sSymbol)
             Case "Position"
                 Dim oPosition As IPosition = CVTMain.OpenPosition(tSymbol.sSymbol)
                 Return If(oPosition Is Nothing, String.Empty, CObj(oPosition.AggregateQuantity))
@@ -208,6 +212,31 @@ Friend Class CFocusList
         End Select
         Return String.Empty
     End Function
+
+    ''' <summary>The setup column's cell: a square for each column of the setup, in the colour its rule gave (empty where none did).</summary>
+    Private Sub moGrid_CellPainting(ByVal sender As Object, ByVal e As DataGridViewCellPaintingEventArgs) Handles moGrid.CellPainting
+        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse moGrid.Columns(e.ColumnIndex).Name <> "Setup" Then Exit Sub
+        e.Paint(e.CellBounds, DataGridViewPaintParts.Background Or DataGridViewPaintParts.Border Or DataGridViewPaintParts.SelectionBackground)
+        Dim sData As String = If(CStr(e.Value), String.Empty)
+        Dim anColors() As Integer = Nothing, abCurrent() As Boolean = Nothing
+        Dim nSquares As Integer = goEasySetupManager.ExtractDrawInfo(goGlobals.MainPeriodicity, goGlobals.MainCompression, sData, anColors, abCurrent)
+        Dim nSize As Integer = e.CellBounds.Height - 6
+        Dim asTips As New List(Of String)
+        For nSquare As Integer = 0 To nSquares - 1
+            Dim oSquare As New Drawing.Rectangle(e.CellBounds.X + 3 + nSquare * (nSize + 3), e.CellBounds.Y + 3, nSize, nSize)
+            If anColors(nSquare) <> -1 Then
+                Using oBrush As New Drawing.SolidBrush(Drawing.ColorTranslator.FromWin32(anColors(nSquare)))
+                    e.Graphics.FillRectangle(oBrush, oSquare)
+                End Using
+            End If
+            e.Graphics.DrawRectangle(If(abCurrent(nSquare), Drawing.Pens.Black, Drawing.Pens.Gray), oSquare)
+            asTips.Add(goEasySetupManager.ExtractTooltipInfo(goGlobals.MainPeriodicity, goGlobals.MainCompression, sData, nSquare))
+        Next
+        ' The setup's name after its squares; the tip gives each coloured square's timeframe and rule.
+        TextRenderer.DrawText(e.Graphics, goEasySetupManager.ExtractTooltipInfo(goGlobals.MainPeriodicity, goGlobals.MainCompression, sData, -1), e.CellStyle.Font, New Drawing.Point(e.CellBounds.X + 3 + nSquares * (nSize + 3), e.CellBounds.Y + 3), If((e.State And DataGridViewElementStates.Selected) <> 0, e.CellStyle.SelectionForeColor, e.CellStyle.ForeColor))
+        moGrid.Rows(e.RowIndex).Cells(e.ColumnIndex).ToolTipText = String.Join(vbLf, asTips)
+        e.Handled = True
+    End Sub
 
     ''' <summary>One column's values anew (the leading indicator's clocks as they arrive).</summary>
     Friend Sub RefreshColumn(ByVal sColumn As String)

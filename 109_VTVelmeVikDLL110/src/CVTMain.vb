@@ -594,6 +594,12 @@ Partial Public Class CVTMain
         mcolSymbolCommands.Clear()
     End Sub
 
+    ''' <summary>The symbol's easy setup squares in the main timeframe (of its best strategy), as its analysis left them.</summary>
+    Friend Function SetupData(ByVal sSymbol As String) As String
+        Dim oAnalysis As CAnalyze = Nothing
+        Return If(mcolAnalyses.TryGetValue(sSymbol, oAnalysis), oAnalysis.SetupData("", goGlobals.MainPeriodicity, goGlobals.MainCompression), String.Empty)
+    End Function
+
     Friend Sub ReleaseAnalyses()
         For Each oAnalysis As CAnalyze In mcolAnalyses.Values
             modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
@@ -603,7 +609,8 @@ Partial Public Class CVTMain
 
     ''' <summary>
     ''' A queued symbol: its data downloaded (forced or when missing) and reloaded; charted
-    ''' symbols only when asked so; its analysis run (the strategies, with the back-test when forced);
+    ''' symbols only when asked so; its analysis run (the strategies, with the back-test when forced), its
+    ''' easy setup's squares worked out;
     ''' the charts showing it take the new bars.
     ''' </summary>
     Private Sub ProcessSymbolCommand(ByVal oCommand As CSymbolCommand)
@@ -620,13 +627,15 @@ Partial Public Class CVTMain
                         modMain.goDataServer.FreeReference(oData, Nothing)
                     End If
                 End If
-                If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then
+                If (oCommand.nCommand And (enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolCalculateEasyColumns)) <> 0 Then
                     Dim oAnalysis As CAnalyze = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                     If Not oAnalysis Is Nothing Then
                         ' The stored bars of a symbol no chart shows are loaded first, as a chart loads them.
                         Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                         If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, False) : modMain.goDataServer.FreeReference(oData, Nothing)
-                        oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
+                        If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
+                        ' The focus list's setup column: the squares of the symbol's easy setup on its last bars.
+                        If (oCommand.nCommand And enuSymbolCommand.enuSymbolCalculateEasyColumns) <> 0 Then oAnalysis.RunEasySetupColumns(True) : FocusList.DataChanged(.sSymbol)
                         If mcolAnalyses.ContainsKey(.sSymbol) Then modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing) Else mcolAnalyses(.sSymbol) = oAnalysis
                     End If
                 End If
