@@ -204,6 +204,7 @@ Partial Public Class CVTLaunch
         ' Its seasonality module, which the seasonality indicators and windows reach as goGlobals'.
         goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
         goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
+        goGlobals.goSeasonalityModule.LoadSettings()
 
         ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
         ' against them.
@@ -251,6 +252,8 @@ Partial Public Class CVTLaunch
         goProfile = New CProfile
         goProfile.Name = Path.GetFileNameWithoutExtension(sProfilePath)
         goProfileIni = New CIni(goProfile.ProfileDatabase, "Ini")
+        ' The seasonality window's settings are the profile's (made at the start, after the first profile).
+        If Not goGlobals.goSeasonalityModule Is Nothing Then goGlobals.goSeasonalityModule.LoadSettings()
         goGlobals.gdbProfile = modUtility.goDBEngine().OpenDatabase(goProfile.ProfileDatabase)
         CWorld.CreateTables(goGlobals.gdbProfile)
         ' The chart drawings of the profile's symbols.

@@ -1,6 +1,7 @@
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
+Imports System.Windows.Forms
 Imports ZenveLor
 
 ''' <summary>
@@ -10,14 +11,22 @@ Imports ZenveLor
 ''' </summary>
 Public Class SeasonalityTests
 
-    ''' <summary>A made symbol of two years (2022 and 2023: ACME's bars a year apart) in the focus list, charted.</summary>
-    Private Shared Function TwoYearChart(ByRef oWindow As Object) As CyraLia.CChart
+    ''' <summary>A made symbol of two years (2022 and 2023: ACME's bars, and the same 52 weeks before) in the focus list; its bars' lines.</summary>
+    Private Shared Function TwoYearSymbol() As String()
         Dim colLines As New List(Of String)(File.ReadAllLines(Path.Combine(msDir, "Data", "ACME.csv")))
         Dim asYear2023() As String = colLines.Skip(1).ToArray()
-        colLines.InsertRange(1, asYear2023.Select(Function(s) "2022" & s.Substring(4)))
+        colLines.InsertRange(1, asYear2023.Select(Function(s) Date.ParseExact(s.Substring(0, 8), "yyyyMMdd", Nothing).AddDays(-364).ToString("yyyyMMdd") & s.Substring(8)))
         File.WriteAllLines(Path.Combine(msDir, "Data", "SEAS.csv"), colLines)
         Dim bGroup, bExists As Boolean
         VelnoMex.modUtilityMain.goWorld.AddSymbol("SEAS", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, "Seasonal Made", "SEAS", "Made", 0, "CSV", "Data\SEAS.csv", bGroup, bExists, True)
+        ' Listed (its bars loaded), as the profile opened lists its symbols.
+        Converted().mnuFileOpenProfileClick("Default")
+        Return colLines.Skip(1).ToArray()
+    End Function
+
+    ''' <summary>The made symbol of two years, charted.</summary>
+    Private Shared Function TwoYearChart(ByRef oWindow As Object) As CyraLia.CChart
+        Dim asYear2023() As String = TwoYearSymbol().Where(Function(s) s.StartsWith("2023")).ToArray()
         Dim tSymbol As New tSymbol With {.sSymbol = "SEAS", .sDisplaySymbol = "SEAS", .sName = "Seasonal Made", .sCountry = "US", .sExchange = "NASDAQ", .sGroup = "Made", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
         oWindow = GetType(VTVelmeVikDLL110.CVTMain).GetMethod("OpenChart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Converted(), New Object() {tSymbol, enuPeriodicity.enuPeriodDaily, 1S})
         Dim oChart As CyraLia.CChart = CType(oWindow.GetType().GetProperty("Chart", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oWindow), CyraLia.CChart)
@@ -78,6 +87,47 @@ Public Class SeasonalityTests
             Assert.Equal(sErrors, LoggedErrors())
         Finally
             GetType(VTVelmeVikDLL110.CVTMain).GetMethod("CloseChart", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Converted(), New Object() {oWindow})
+            VelnoMex.modUtilityMain.goWorld.RemoveSymbol("SEAS", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, "Made", True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The seasonality window, opened as its callers open it (goGlobals' module, ShowUI) for the
+    ''' symbol of two years: its table holds, for each year, each month's yield from the last close
+    ''' of the month before to the month's last close, as the symbol's bars give them.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSeasonalityWindowTablesTheMonthlyYieldsOfTheSymbolsBars()
+        Program.Main()
+        Dim sErrors As String = LoggedErrors()
+        Dim asBars() As String = TwoYearSymbol()
+        Try
+            VelnoMex.modUtilityMain.goGlobals.goSeasonalityModule.ShowUI("SEAS", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
+            Dim oWindow As CyraLia.frmSeasonality = OpenForms(Of CyraLia.frmSeasonality)().Single()
+            Dim oGrid As DataGridView = Controls(oWindow).OfType(Of DataGridView)().Single()
+            Try
+                ' The last close of each month, by year and month.
+                Dim colMonthEnds As New SortedDictionary(Of String, Double)
+                For Each sBar As String In asBars
+                    Dim asFields() As String = sBar.Split(","c)
+                    colMonthEnds(asFields(0).Substring(0, 6)) = Double.Parse(asFields(5), Globalization.CultureInfo.InvariantCulture)
+                Next
+                Dim asMonths() As String = colMonthEnds.Keys.ToArray()
+                Dim nChecked As Integer
+                For nMonth As Integer = 1 To asMonths.Length - 1
+                    Dim sYear As String = asMonths(nMonth).Substring(0, 4)
+                    Dim sColumn As String = Globalization.DateTimeFormatInfo.CurrentInfo.GetAbbreviatedMonthName(CInt(asMonths(nMonth).Substring(4)))
+                    Dim oRow As DataGridViewRow = oGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = sYear)
+                    Dim fYield As Double = colMonthEnds(asMonths(nMonth)) / colMonthEnds(asMonths(nMonth - 1)) - 1
+                    Assert.Equal(fYield.ToString("0.00%"), CStr(oRow.Cells(sColumn).FormattedValue))
+                    nChecked += 1
+                Next
+                Assert.Equal(23, nChecked)
+            Finally
+                oWindow.Close()
+            End Try
+            Assert.Equal(sErrors, LoggedErrors())
+        Finally
             VelnoMex.modUtilityMain.goWorld.RemoveSymbol("SEAS", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, "Made", True)
         End Try
     End Sub
