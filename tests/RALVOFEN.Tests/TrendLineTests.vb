@@ -44,9 +44,9 @@ Public Class TrendLineTests
     ''' The bar-count pivots of period 2 find the lows 10, 16 and 22 (22 known at bar 24, as bars 23
     ''' and 24 do not go under it) and no earlier one. From the low found at bar 24 back, the three
     ''' fit the line rising 0.5 a bar, the three points a line needs. A line found at bar 24 from a
-    ''' first touch at 10 is searched up to 10 + (24 - 10 + 1) = 25 (distance limit 1), and bar 25's
-    ''' -9 lies far more than an average range under the line's 3: a break (TALNERIA) of a rising
-    ''' line, a short, from bar 10 to bar 25.
+    ''' first touch at 10 is searched up to 10 + 1.5 * (24 - 10 + 1), past the last bar (distance
+    ''' limit 1.5), and bar 25's -9 lies far more than an average range under the line's 3: a break
+    ''' (TALNERIA) of a rising line, a short, from bar 10 to bar 25.
     ''' </summary>
     <Fact>
     Public Sub ATrendLineBreakIsFoundAtTheBarThatFallsThroughTheLine()
