@@ -3,8 +3,9 @@ Imports ZenveLor
 ''' <summary>
 ''' A made daily series of one NYSE symbol, "MADE": bars given by the test, one calendar day apart
 ''' from 1 January 2020 (or on the dates the test gives), its trade periods from the exchange's
-''' calendar, and the point-and-figure columns and average true range of the series as worked out
-''' by hand for the test. Members the plug-ins under test do not read throw.
+''' calendar, the point-and-figure columns and average true range of the series as worked out by
+''' hand for the test, and its pivot points as the program's data series works them out. Members
+''' the plug-ins under test do not read throw.
 ''' </summary>
 Public Class CMadeDP
     Inherits COTDPBase
@@ -358,8 +359,15 @@ Public Class CMadeDP
     End Function
 
     Public Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
-        If nType <> enuDPCalculationType.enuDPCalculationTypePointAndFigure Then Throw New NotImplementedException()
-        Return PointAndFigure
+        If nType = enuDPCalculationType.enuDPCalculationTypePointAndFigure Then Return PointAndFigure
+        If nType <> enuDPCalculationType.enuDPCalculationTypePivotPoints Then Throw New NotImplementedException()
+        ' As 084's CDP: 090's zigzag calculation of the term, with the caller's parameters.
+        Dim oPivots As New VTIndi110.CCalc_DPZigZags With {.Term = nTerm}
+        For i As Integer = 0 To oPivots.NumParameters - 1
+            oPivots.ParameterValue(i) = afParam(i)
+        Next
+        oPivots.Calculate(Me, 0)
+        Return oPivots
     End Function
 
     Public Overrides Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dTickSize As Double, ByVal oTimeframe As IPeriod, ByVal oTradePeriod As INSTradePeriodPC, ByVal oDPMgr As IOTDPMgr, ByVal oCOTCmdtyData As CCOTCommodityDataBase, ByVal oSeasonalityData As CSeasonalityBase, ByVal bSetTradePeriodDP As Boolean)
@@ -389,8 +397,8 @@ Public Class CMadeDP
         End Get
     End Property
 
+    ''' <summary>The bars never change, so neither does a calculation.</summary>
     Public Overrides Sub UpdateCalculations(ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
     End Sub
 
     Public Overrides Sub SetArrTBO(ByRef alTBO() As Integer)

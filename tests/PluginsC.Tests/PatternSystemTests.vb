@@ -156,4 +156,29 @@ Public Class PatternSystemTests
         Assert.Equal({Tuple.Create(enuSignals.enuSignalsLong, 62)}, Signals(oSystem, New CMadeDP(Bars(afOHLC.ToArray()))))
     End Sub
 
+    ''' <summary>
+    ''' The made symbol TLBX of the chart's trendline-break test: 40 closes falling from 60 to 50
+    ''' with a ripple of 1 every 8 bars, then 60 rising along 50 + 0.25 a bar in swings of 3 that
+    ''' touch the line at bars 40, 55, 70 and 85, then closes 3 to 8 under it from bar 100; each bar
+    ''' opens at the close before and reaches 0.3 past both. 011's trendline system finds the line
+    ''' of the lows from bar 41: long at bar 87, where the bounce at 85 is known, short at bar 100,
+    ''' which breaks it. A line is searched from its first point for Distance Limit (1.5) times its
+    ''' length up to the bar that found it; with 1 it expires the bar after that one: no signal.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTrendlineSystemTradesTheBounceAndTheBreakOfALine()
+        Dim fnRipple As Func(Of Integer, Integer, Single, Single) = Function(i, nPeriod, fHeight) fHeight * 2 * Math.Min(i Mod nPeriod, nPeriod - i Mod nPeriod) / nPeriod
+        Dim afClose() As Single = Enumerable.Range(0, 108).Select(Function(i) CSng(If(i < 40, 60 - 0.25 * i + fnRipple(i, 8, 1), If(i < 100, 40 + 0.25 * i + fnRipple(i - 40, 15, 3), 65 - {3, 6, 7, 6.5, 7.5, 7, 8, 7.5}(i - 100))))).ToArray()
+        Dim afOHLC As New List(Of Single)
+        For i As Integer = 0 To afClose.Length - 1
+            Dim fOpen As Single = afClose(Math.Max(0, i - 1))
+            afOHLC.AddRange({fOpen, Math.Max(fOpen, afClose(i)) + 0.3F, Math.Min(fOpen, afClose(i)) - 0.3F, afClose(i)})
+        Next
+        Dim oSystem As CSystemBase = Create(Of CSystemBase)("VTPatternSystemsThree110.nsl.dll", "VTPatternSystemsThree110.CSystemPATTDL")
+
+        Assert.Equal({Tuple.Create(enuSignals.enuSignalsLong, 87), Tuple.Create(enuSignals.enuSignalsShort, 100)}, Signals(oSystem, New CMadeDP(Bars(afOHLC.ToArray()))))
+        oSystem.ParameterValue(12) = 1
+        Assert.Empty(Signals(oSystem, New CMadeDP(Bars(afOHLC.ToArray()))))
+    End Sub
+
 End Class
