@@ -332,6 +332,15 @@ Friend Class frmTradePlanEditor
         End If
     End Sub
 
+    ''' <summary>Enter in the stop's parameters ends the edit and keeps the value (Mono's grid, moving on, fails past its last row).</summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Enter AndAlso grdStopParams.ContainsFocus Then
+            grdStopParams.EndEdit()
+            Return True
+        End If
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
     Private Sub cboNextStep_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboNextStep.SelectedIndexChanged
         Dim oCondition As ITradeCondition = CurrentCondition()
         If mbFilling OrElse oCondition Is Nothing Then Exit Sub

@@ -66,7 +66,8 @@ Friend Class CMadeMarket
 
     ''' <summary>
     ''' The program's utility as far as the brokerage engine asks it: the mode, the symbols of
-    ''' this market, the current chart's period (daily), the main window (none) and the rest answered empty.
+    ''' this market, the current chart's period (daily), the main window (none), one stop of the
+    ''' program's (Break Even) and the rest answered empty.
     ''' </summary>
     Friend Function Utility(ByVal nMode As enuMode) As IOTUtility
         Return MadeObject(Of IOTUtility).Make(
@@ -83,7 +84,9 @@ Friend Class CMadeMarket
             "MainWindowDetails", New Func(Of Object(), Object)(Function(a)
                                                                    a(0) = MadeObject(Of IWindowInfo).Make("Handle", 0)
                                                                    Return Nothing
-                                                               End Function))
+                                                               End Function),
+            "GetSDKCollection", New Func(Of Object(), Object)(Function(a) If(CInt(a(0)) = IOTUtility.enuSDKCollectionType.enuStops, New SortedList From {{"Break Even Stop", "VTStops110.CStops_BreakEven"}}, Nothing)),
+            "CreateStop", New Func(Of Object(), Object)(Function(a) New VTStops110.CStops_BreakEven))
     End Function
 End Class
 

@@ -122,6 +122,41 @@ Public Class TradePlanJobsTests
     End Sub
 
     <Fact>
+    Public Sub AStopParameterEnteredWithEnterIsKeptAfterOKAndReopening()
+        Dim oPlans As ITradePlanManager = PaperBroker(New CMadeMarket).TradePlanManager
+        Dim asShown() As String = Nothing
+        Dim fnEdit As Action(Of Form) = Sub(f)
+                                            CType(Ctl(f, "lvwTemplates"), ListView).FindItemWithText("Default").Selected = True
+                                            Click(f, "cmdEdit")
+                                        End Sub
+        ' Edit > Trade Plans > Default > Edit: the condition waits for a stop, whose first parameter
+        ' is typed in its grid (one row shown, no new-row line) and entered with Enter.
+        Drive("frmTradePlanTemplates", fnEdit,
+              "frmTradePlanEditor", Sub(f)
+                                        Choose(f, "cboConditionType", 2)
+                                        Dim oGrid As DataGridView = CType(Ctl(f, "grdStopParams"), DataGridView)
+                                        oGrid.CurrentCell = oGrid.Rows(0).Cells(1)
+                                        oGrid.BeginEdit(True)
+                                        oGrid.EditingControl.Text = "3"
+                                        oGrid.EditingControl.PreProcessMessage(Message.Create(oGrid.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+                                        Click(f, "cmdOK")
+                                    End Sub,
+              "frmTradePlanTemplates", fnEdit,
+              "frmTradePlanEditor", Sub(f)
+                                        asShown = CType(Ctl(f, "grdStopParams"), DataGridView).Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value.ToString & " " & r.Cells(1).Value.ToString).ToArray
+                                        Click(f, "cmdCancel")
+                                    End Sub,
+              "frmTradePlanTemplates", Sub(f) Click(f, "cmdClose"))
+        Dim sError As String = ""
+        Assert.True(oPlans.ManageTemplates(True, sError), sError)
+        Assert.Equal({"Threshold 3", "Stop 0", "ATR Period 14", "Maximum Bars 0"}, asShown)
+        ' Read again from its file.
+        oPlans.CacheTemplates()
+        Assert.Equal(3.0F, oPlans.TradePlanTemplate("Default").LongPlan.Steps(0).Conditions(0).StopInfo.afParamValues(0))
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+    <Fact>
     Public Sub AStrategysTradePlansBlockEditsItsTemplateInTheEditor()
         Dim oClient As IBrokerClient = PaperBroker(New CMadeMarket)
         Call New VTVotingEngine110.CVotingEngineLib().SetTradePlanManager(oClient.TradePlanManager)
