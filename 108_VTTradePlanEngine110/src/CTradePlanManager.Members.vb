@@ -502,7 +502,7 @@ Partial Public Class CTradePlanManager
 
     Public Function GetBasketID(ByVal sBroker As String, ByVal oPosition As IPosition) As String Implements ITradePlanManager.GetBasketID
         Dim sID As String = ""
-        mcolBaskets.TryGetValue(PositionKey(sBroker, oPosition), sID)
+        If Not mcolBaskets.TryGetValue(PositionKey(sBroker, oPosition), sID) Then Return ""
         Return sID
     End Function
 

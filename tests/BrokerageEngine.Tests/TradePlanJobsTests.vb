@@ -243,11 +243,17 @@ Public Class TradePlanJobsTests
     End Sub
 
     <Fact>
-    Public Sub AGroupsBasketIsTradedAndClosed()
+    Public Sub AGroupsBasketIsTradedShownAndClosed()
         Dim oMarket As New CMadeMarket
         oMarket.AddStock("ACME", 20)
         oMarket.AddStock("BETA", 50)
+        oMarket.AddStock("CRUX", 10)
         Dim oClient As IBrokerClient = PaperBroker(oMarket)
+        ' A position in no basket beside it: 100 CRUX bought at market.
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "CRUX", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 10, .sAccountName = "Practice"}, sToken, Nothing), sToken)
         Dim asQuantities() As String = Nothing, sStatus As String = ""
         ' Trade Basket of the focus list's group "Tech": 1,000 for each symbol, at market.
         Drive("frmBasket", Sub(f)
@@ -262,21 +268,30 @@ Public Class TradePlanJobsTests
         Assert.Equal({"ACME 50", "BETA 20"}, asQuantities)
         Assert.Equal("2 of 2 trades of the basket 'Tech' placed in Practice.", sStatus)
 
-        ' Filled at the opening, the positions are the basket's.
-        oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(1))
-        oMarket.DataManager.Tick("BETA", 50, oMarket.Opening.AddMinutes(1))
-        Dim oPositions As IPositionCollection = oClient.OpenPositionCollection
-        For Each sSymbol As String In {"ACME", "BETA"}
-            Dim oPosition As IPosition = oPositions.Position("Practice", sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)
-            Assert.Equal("Tech", oClient.TradePlanManager.GetBasketID(oClient.Broker, oPosition))
+        ' Filled at the opening, the positions are the basket's; CRUX's is in none.
+        For Each sSymbol As String In {"ACME", "BETA", "CRUX"}
+            oMarket.DataManager.Tick(sSymbol, oMarket.DataManager.Series(sSymbol).Close(0), oMarket.Opening.AddMinutes(1))
         Next
+        Dim oPositions As IPositionCollection = oClient.OpenPositionCollection
+        Assert.Equal({"Tech", "Tech", ""}, {"ACME", "BETA", "CRUX"}.Select(Function(s) oClient.TradePlanManager.GetBasketID(oClient.Broker, oPositions.Position("Practice", s, "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0))).ToArray)
 
-        ' Close Basket sells them; the sales fill on the next trades.
+        ' View > Brokerage > Open Positions > Basket: the basket's row, with its symbols' figures.
+        oClient.ShowPositionInfo()
+        Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
+        CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
+        Dim oBaskets As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+        Dim fnRows = Function() Enumerable.Range(0, oBaskets.RowCount).Select(Function(n) String.Join("|", {"Grouping", "Num Longs", "Shares Long", "Value Longs"}.Select(Function(c) CStr(oBaskets.Columns(c).CellValue(n))))).ToArray
+        Assert.Equal({"Tech|2|70|2000"}, fnRows())
+
+        ' Close Basket sells them at their last prices: both sales credited (the cash less CRUX's
+        ' 1,000 alone), the history holding both.
         oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")
-        oMarket.DataManager.Tick("ACME", 21, oMarket.Opening.AddMinutes(2))
-        oMarket.DataManager.Tick("BETA", 51, oMarket.Opening.AddMinutes(2))
         Assert.Null(oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         Assert.Null(oClient.OpenPositionCollection.Position("Practice", "BETA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Assert.Empty(fnRows())
+        Assert.Equal({49000.0, 50000.0}, {oClient.AccountCollection.Account("Practice").CurrentCash, oClient.AccountCollection.Account("Practice").CurrentEquity})
+        Assert.Equal({"ACME 20", "BETA 50"}, oClient.HistPositionCollection.PositionsByAccount("Practice").SelectMany(Function(m) m.Positions).Select(Function(p) p.Symbol & " " & p.ExitPrice).OrderBy(Function(s) s).ToArray)
+        oClient.Disconnect()
         Assert.Equal("", ErrorLog())
     End Sub
 
