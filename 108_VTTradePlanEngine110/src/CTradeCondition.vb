@@ -257,7 +257,7 @@ Public Class CTradeCondition
         If moStop IsNot Nothing Then moStop.Plot(oDP, oSignals, oIndicators, oSystemPlot, anLongScore, anShortScore)
     End Sub
 
-    ''' <summary>Script rules are not run by this engine; a rule is never met here.</summary>
+    ''' <summary>No condition of this program has a script rule (the editor makes order and stop conditions only), so none is met.</summary>
     Public Function TestVBA(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal nMode As enuMode, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, ByVal anLongScore() As Short, ByVal anShortScore() As Short, ByRef nExitRec As Integer) As Boolean Implements ITradeCondition.TestVBA
         Return False
     End Function

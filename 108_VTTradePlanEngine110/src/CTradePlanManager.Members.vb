@@ -214,7 +214,12 @@ Partial Public Class CTradePlanManager
         oIni.Dispose()
     End Sub
 
-    ''' <summary>No template is kept per symbol or signal: the callers fall back to the default.</summary>
+    ''' <summary>
+    ''' The template of the traded signal's strategy: the signals are the profile's best strategy's,
+    ''' which 084's LoadStrategies clears and nothing in the program sets, so they are the analysis'
+    ''' "All Strategies" (109 CSignalWatch.GetCurrentSignalsAndPatterns), of no one template.
+    ''' Nothing: the callers fall back to the default template.
+    ''' </summary>
     Public Function LoadSignalTemplate(ByVal sProfile As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As ITradePlanTemplate Implements ITradePlanManager.LoadSignalTemplate
         Return Nothing
     End Function
@@ -364,6 +369,7 @@ Partial Public Class CTradePlanManager
         Return tState
     End Function
 
+    ''' <summary>No positions are gathered: only TradePlanState asks, and nothing in the program asks for a plan's state.</summary>
     Public Function GetPositionInfo(ByVal oTradePlan As ITradePlan, ByVal oDP As CNSDPBase) As List(Of CPositionInfo) Implements ITradePlanManager.GetPositionInfo
         Return New List(Of CPositionInfo)
     End Function
@@ -599,8 +605,30 @@ Partial Public Class CTradePlanManager
         Return nPlaced
     End Function
 
-    ''' <summary>The choke stops of the throttle's trades are carried by the trades themselves.</summary>
+    ''' <summary>
+    ''' The open throttle's choke (its ChokeValue, in points or a percent of the price) becomes the
+    ''' stop of each throttle trade held: below a long position's last price, above a short's. A
+    ''' trailing choke only moves a stop toward the price.
+    ''' </summary>
     Public Sub SetChokeToPrivoTraTrades() Implements ITradePlanManager.SetChokeToPrivoTraTrades
+        Dim oManager As IPositionManager
+        Dim tTrade As TypeThrottleTrade
+        Dim dStop As Double
+        If moThrottle Is Nothing OrElse moBroker Is Nothing OrElse moBroker.OpenPositionCollection Is Nothing Then Exit Sub
+        For Each sKey As String In New List(Of String)(mcolThrottleTrades.Keys)
+            tTrade = mcolThrottleTrades(sKey)
+            oManager = moBroker.OpenPositionCollection.Position(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
+            If oManager Is Nothing OrElse oManager.NumPositions = 0 OrElse oManager.Positions(0).LastPrice <= 0 Then Continue For
+            tTrade.dLastPrice = oManager.Positions(0).LastPrice
+            tTrade.bLong = oManager.Positions(0).AggregateQuantity > 0
+            dStop = If(moThrottle.ChokeInPoints, moThrottle.ChokeValue, tTrade.dLastPrice * moThrottle.ChokeValue / 100)
+            dStop = If(tTrade.bLong, tTrade.dLastPrice - dStop, tTrade.dLastPrice + dStop)
+            If tTrade.dChokeStop = 0 OrElse Not moThrottle.TrailingChoke OrElse If(tTrade.bLong, dStop > tTrade.dChokeStop, dStop < tTrade.dChokeStop) Then
+                tTrade.dChokeStop = dStop
+                tTrade.dChokeUpdate = Now
+            End If
+            mcolThrottleTrades(sKey) = tTrade
+        Next
     End Sub
 
     ''' <summary>Closes the positions of one throttle group (or all) in the account.</summary>
@@ -817,8 +845,10 @@ Partial Public Class CTradePlanManager
         End If
         MessageBox.Show(sText, TL("Stop Details"), MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
-    ''' <summary>This engine writes no script files, so there is none to clear.</summary>
+    ''' <summary>The trade plans' script folder (what compiling a Trade Plans block's rules left there) is removed, at the start and the end.</summary>
     Public Sub ClearVBAFolder() Implements ITradePlanManager.ClearVBAFolder
+        Dim sFolder As String = Path.Combine(modAppUtils.AppPath, "VBA", "TradePlans")
+        If Directory.Exists(sFolder) Then Directory.Delete(sFolder, True)
     End Sub
     Default Public ReadOnly Property GraphObject(ByVal sChartID As String) As CGraphBase Implements ITradePlanManager.GraphObject
         Get
@@ -856,6 +886,7 @@ Partial Public Class CTradePlanManager
     Public Sub RefreshTradeThrottle(ByVal bUpdateMarketState As Boolean) Implements ITradePlanManager.RefreshTradeThrottle
         If moThrottle IsNot Nothing Then moThrottle.RefreshUI(bUpdateMarketState)
     End Sub
+    ''' <summary>Nothing to start: only the broker's lab session (088 CLabControl) calls it, and nothing in the program starts that.</summary>
     Public Sub StartLabSession() Implements ITradePlanManager.StartLabSession
     End Sub
     ''' <summary>The program's one quick trade window, shared by every manager as the throttle is.</summary>

@@ -51,4 +51,17 @@ Public Class EngineStartTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    ''' <summary>At the end, as at the start, the engine removes the trade plans' script folder (what compiling a block's rules left).</summary>
+    <Fact>
+    Public Sub TheEnginesEndClearsTheTradePlansScriptFolder()
+        Dim oEngine As IBrokerManager = StartedEngine()
+        Dim sFolder As String = IO.Path.Combine(msDir, "VBA", "TradePlans", "_Plans_1")
+        IO.Directory.CreateDirectory(sFolder)
+        IO.File.WriteAllText(IO.Path.Combine(sFolder, "_Plans_1_LongPlan_0_0.vb"), "Return Close > Open")
+
+        CType(oEngine, IDisposable).Dispose()
+        Assert.False(IO.Directory.Exists(IO.Path.Combine(msDir, "VBA", "TradePlans")))
+        Assert.True(IO.Directory.Exists(IO.Path.Combine(msDir, "VBA")))
+    End Sub
+
 End Class

@@ -46,7 +46,7 @@ Public Class TradePlanJobsTests
     End Sub
 
     ''' <summary>The paper broker on a made market with an account "Practice", the program's default broker.</summary>
-    Private Shared Function PaperBroker(ByVal oMarket As CMadeMarket) As IBrokerClient
+    Friend Shared Function PaperBroker(ByVal oMarket As CMadeMarket) As IBrokerClient
         Dim oClient As IBrokerClient = PaperTradingTests.ConnectedPaperBroker(NewBrokerageDB(), oMarket)
         PaperTradingTests.OpenAccount(oClient, "Practice")
         goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", oClient)

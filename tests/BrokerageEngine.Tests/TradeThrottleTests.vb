@@ -12,13 +12,14 @@ Public Class TradeThrottleTests
         Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().FullName = "VTTradeThrottle110.frmTradeThrottle" AndAlso f.Visible).ToArray()
     End Function
 
-    <Fact>
-    Public Sub TheMenuOpensTheThrottleWindowOnceAndTheBrokersChangeClosesIt()
-        Dim oEngine As IBrokerManager = EngineStartTests.StartedEngine()
+    ''' <summary>The program's start as far as the throttle needs it, in the engine's folder.</summary>
+    Private Shared Sub LayOutThrottle()
         ' The program's start: the methods of its Dlls\VTTradeThrottle110.dll (as the build lays it out).
         Directory.CreateDirectory(Path.Combine(msDir, "Dlls"))
         File.Copy(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "out", "Dlls", "VTTradeThrottle110.dll")), Path.Combine(msDir, "Dlls", "VTTradeThrottle110.dll"))
         modOTError.SilentReport = True
+        goProcess = MadeObject(Of IOTProcessStatus).Make()
+        modUtilityMain.goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make()
         Dim oVotingEngine As New CVotingEngineLib
         oVotingEngine.InitError(msDir, "Brokerage.log")
         oVotingEngine.Initialize()
@@ -33,6 +34,12 @@ Public Class TradeThrottleTests
         Dim oTradePeriods As New VTExchangeMgr110.CTradePeriodMgr With {.DefaultCountry = "US", .DefaultExchange = "NASDAQ"}
         oTradePeriods.InitializeADO(msDir & "\Database\ExchangeInfo.otd")
         goTradePeriodMgr = oTradePeriods
+    End Sub
+
+    <Fact>
+    Public Sub TheMenuOpensTheThrottleWindowOnceAndTheBrokersChangeClosesIt()
+        Dim oEngine As IBrokerManager = EngineStartTests.StartedEngine()
+        LayOutThrottle()
 
         oEngine.GlobalTradePlanManager.ShowTradeThrottle(Today, True, False)
         Assert.Single(ThrottleWindows())
@@ -45,6 +52,37 @@ Public Class TradeThrottleTests
         Assert.Empty(ThrottleWindows())
         Assert.True(oWindow.IsDisposed)
         Assert.Equal("", ErrorLog())
+    End Sub
+
+    ''' <summary>
+    ''' The throttle's Choke button sets its choke (3 % of the price, the window's default) as the
+    ''' stop of the throttle's trade held, from the position's last price: not trailing, each click
+    ''' sets it anew.
+    ''' </summary>
+    <Fact>
+    Public Sub TheChokeButtonSetsTheStopOfTheThrottlesTrades()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("ACME", 20)
+        Dim oPlans As ITradePlanManager = TradePlanJobsTests.PaperBroker(oMarket).TradePlanManager
+        goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", goBrokerManager.DefaultBroker, "TradePlanManager", oPlans)
+        LayOutThrottle()
+        oPlans.ShowTradeThrottle(Today, True, False)
+        Try
+            Dim tTrade As New TypeThrottleTrade With {.sAccount = "Practice", .bLong = True, .nQuantity = 100, .dLastPrice = 20, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1}
+            tTrade.oSymbol.sSymbol = "ACME" : tTrade.oSymbol.sCountry = "US" : tTrade.oSymbol.sExchange = "NYSE" : tTrade.oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock
+            oPlans.SubmitPrivoTraTrades(New SortedList(Of String, TypeThrottleTrade) From {{"ACME", tTrade}}, False, "(None)", False)
+            oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(1))
+            Dim oChoke As Button = CType(ThrottleWindows().Single().Controls.Find("cmdChoke", True).Single(), Button)
+
+            oChoke.PerformClick()
+            Assert.Equal(19.4, oPlans.ThrottleTrades.Values.Single().dChokeStop, 6)
+            oMarket.DataManager.Tick("ACME", 22, oMarket.Opening.AddMinutes(2))
+            oChoke.PerformClick()
+            Assert.Equal(21.34, oPlans.ThrottleTrades.Values.Single().dChokeStop, 6)
+            Assert.Equal("", ErrorLog())
+        Finally
+            oPlans.CloseTradeThrottle(False)
+        End Try
     End Sub
 
 End Class
