@@ -311,11 +311,11 @@ Partial Public Class CChart
                     ' before it is refreshed.
                     Call moTemplate.GetPlots(oPlotTemplate)
                     ' dispose if new plot
-                    If oPlotTemplate(lPlotNum).Plottable IsNot oSystemPlot.GetChild Then
-                        Call oPlotTemplate(lPlotNum).Plottable.Dispose()
+                    If oPlotTemplate.Item(lPlotNum).Plottable IsNot oSystemPlot.GetChild Then
+                        Call oPlotTemplate.Item(lPlotNum).Plottable.Dispose()
                     End If
                     ' update current collection
-                    oPlotTemplate(lPlotNum).Plottable = CType(oSystemPlot.GetChild, IZalviRo)
+                    oPlotTemplate.Item(lPlotNum).Plottable = CType(oSystemPlot.GetChild, IZalviRo)
                     ' set collection with updated plottable
                     Call moTemplate.SetPlots(oPlotTemplate)
                     ' dispose collection (with updated plottable, if applicable)

@@ -35,7 +35,7 @@ Public Class frmPlottableSettings
 #End Region
 
 #Region "Form Code"
-    Private WithEvents ctlPlottableSettings As ctlPlottableSettings
+    Private WithEvents ctlPlottableSettings As New ctlPlottableSettings
     Protected Overrides Sub TranslateForm()
         cmdOK.Text = TL("&OK")
         cmdCancel.Text = TL("&Cancel")
@@ -225,7 +225,7 @@ Public Class frmPlottableSettings
         If mbParamSettingOnly Then Exit Sub
 
         If bRecalcAll Then
-            moPicture.RecalcChart(enuRecalcChart.enuRecalcChartRefresh, moPlot)
+            moPicture.RecalcChart(enuRecalcChart.enuRecalcChartSystemPlot, moPlot)
             ' A full recalculation can rebuild the plot's child, so the plottable is fetched again
             ' and the control is repointed. Otherwise later edits and ReverseChanges would go to
             ' the old object. moCopy stays the clone made when the form opened.

@@ -91,7 +91,7 @@ Public Class ChartMouseTests
         CloseChart(oWindow)
     End Sub
 
-    Private Shared Function Items(ByVal colItems As ToolStripItemCollection) As IEnumerable(Of ToolStripItem)
+    Friend Shared Function Items(ByVal colItems As ToolStripItemCollection) As IEnumerable(Of ToolStripItem)
         Return colItems.OfType(Of ToolStripMenuItem)().SelectMany(Function(o) {CType(o, ToolStripItem)}.Concat(Items(o.DropDownItems)))
     End Function
 
