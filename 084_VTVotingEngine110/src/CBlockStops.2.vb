@@ -309,10 +309,10 @@ Partial Public Class CBlockStops
 				End If
 
 				' This test is independent of the entry test above, so one vote line can add both
-				' an entry signal and a sell marker at the same record.
+				' an entry signal and an exit marker at the same record.
 				If (nSignal And &H1F0) <> 0 Then
 					'add Stop signal, note that this comes between vote lines, but goes through the entire vote line array
-					oSignalX.AddSignal(enuSignals.enuSignalsShort, lRecordNumber)
+					oSignalX.AddSignal(enuSignals.enuSignalsExit, lRecordNumber)
 				End If
 			Next lVL
 

@@ -95,6 +95,11 @@ Partial Public Class CBlockStops
 
         If bSignalsOnly Then Return 0
         aoOrders = colOrders.ToArray()
+        ' Each order's fill bar carries its order entry bit, as the trade plans mark theirs: the
+        ' chart's stops (Plot) find the trades by it.
+        For Each oOrder As COrderStrategy In aoOrders
+            If (anSig(oOrder.nEntryRec) And modSignals.SIG_ORDER_MASK) = 0 Then anSig(oOrder.nEntryRec) = anSig(oOrder.nEntryRec) Or If(oOrder.bLong, modSignals.SIG_ORDER_ENTER_LONG, modSignals.SIG_ORDER_ENTER_SHORT)
+        Next
         If aoOrders.Length > 0 Then CreateOrders(oDP, tCommissions, anTBO, nNumBarsPerYear, anSig, aoOrders.Length, aoOrders)
         Return aoOrders.Length
     End Function

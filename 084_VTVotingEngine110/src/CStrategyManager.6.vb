@@ -409,8 +409,8 @@ Partial Public Class CStrategyManager
 
         Try
 
-            ' Only calendar diary plots are drawn; any other plot type does nothing.
-            If oPlot.PlotType = enuPlotType.enuPlotTypeTradePlans Then
+            ' Only stop plots are drawn; any other plot type does nothing.
+            If oPlot.PlotType = enuPlotType.enuPlotTypeStops Then
                 goWorld.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
 
                 'base class, use all symbols

@@ -10,6 +10,10 @@ Imports VelnoMex
 ''' </summary>
 Public Class ChartPlotsStopsTargetsTests
 
+    Private Shared Function Manager() As CyraLia.CChartTemplateMgr
+        Return CType(modUtilityMain.goChartTemplateManager, CyraLia.CChartTemplateMgr)
+    End Function
+
     Private Shared Function Plots(ByVal oChart As CyraLia.CChart) As IEnumerable(Of IOTSystemPlotEx)
         Return CType(ChartMouseTests.Member(oChart, "mcolPlots"), IEnumerable).Cast(Of IOTSystemPlotEx)()
     End Function
@@ -23,6 +27,28 @@ Public Class ChartPlotsStopsTargetsTests
     Private Shared Function Render(ByVal oWindow As Object) As Drawing.Bitmap
         oWindow.GetType().GetMethod("Render", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oWindow, Nothing)
         Return CType(ChartMouseTests.Member(ChartMouseTests.Member(oWindow, "moSurface"), "moBitmap"), Drawing.Bitmap)
+    End Function
+
+    ''' <summary>
+    ''' A copy of the Default template (the shipped one is left as it is), shown by the chart and
+    ''' edited in Chart Options by oEdit, which then closes them.
+    ''' </summary>
+    Private Shared Function EditedCopy(ByVal oWindow As Object, ByVal sName As String, ByVal sTab As String, ByVal oEdit As Action(Of Form)) As CyraLia.CChartTemplate
+        Manager().Duplicate(Manager().GetTemplate("Default", False), sName)
+        Dim oTemplate As CyraLia.CChartTemplate = Manager().GetTemplate(sName, False)
+        Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
+        oChart.Template = oTemplate
+        oChart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+        StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                                                {"frmChartOptions", Sub(oForm)
+                                                                        Dim tabsMain As TabControl = CType(Ctl(oForm, "tabsMain"), TabControl)
+                                                                        tabsMain.SelectedTab = CType(Ctl(oForm, sTab), TabPage)
+                                                                        Application.DoEvents()
+                                                                        oEdit(oForm)
+                                                                        CType(Ctl(oForm, "cmdClose"), Button).PerformClick()
+                                                                    End Sub}},
+                                            Sub() Manager().EditTemplate(oTemplate, Path.Combine(msDir, "VelmeVik.otd"), CyraLia.CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode))
+        Return oTemplate
     End Function
 
     ''' <summary>
@@ -77,6 +103,59 @@ Public Class ChartPlotsStopsTargetsTests
             Assert.Equal(sErrors, LoggedErrors())
         Finally
             ChartMouseTests.CloseChart(oWindow)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Show stops ticked in Chart Options on ACME analysed with the example strategy (its Orders
+    ''' block's fixed loss and eights stops on): across each trade of the strategy shown on the
+    ''' chart its fixed loss stop is drawn, 2% from the entry price.
+    ''' </summary>
+    <Fact>
+    Public Sub ShowStopsDrawsTheStopsOfTheStrategysTrades()
+        Program.Main()
+        Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
+        File.Copy(Path.Combine(msDir, "..", "..", "..", "..", "out", "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        Converted().mnuFileOpenProfileClick("Default")
+        Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
+        Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
+        Try
+            goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock,
+                                                             enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolRunStrategies Or enuSymbolCommand.enuSymbolAnalyzeForceBT,
+                                                             enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass.enuAnalyze)
+            goOTProcessCallback.ProcessCommands(False, True)
+            Dim sErrors As String = LoggedErrors()
+            EditedCopy(oWindow, "Stops", "tabTrades", Sub(oForm) CType(Ctl(oForm, "chkShowStops"), CheckBox).Checked = True)
+            Dim oImage As Drawing.Bitmap = Render(oWindow)
+
+            Dim oStops As IOTSystemPlotEx = Plots(oChart).Single(Function(p) p.PlotType = enuPlotType.enuPlotTypeStops)
+            Assert.True(oStops.NumGraphs > 0, LoggedErrors())
+            Dim oPicture As IOTPicture = CType(oChart, IOTPicture)
+            Dim nScale As Integer = oStops.GetGraph(1).GraphScale
+            Dim nColor As Integer = VTVotingEngine110.CVotingEngineLib.CreateStopObject("VTStops110.CStops_FixedLoss").LineColorDefault(0).ToArgb And &HFFFFFF
+            Dim oAnalyze As VTProcess110.CAnalyze = CType(ChartMouseTests.Member(oChart, "moAnalyze"), VTProcess110.CAnalyze)
+            Dim aoOrders() As COrderStrategy = Nothing
+            oAnalyze.SignalsPC(modUtilityMain.goVote.BestStrategy, enuPeriodicity.enuPeriodDaily, 1).GetOrders(enuPeriodicity.enuPeriodDaily, 1, aoOrders)
+            Dim nChecked As Integer
+            For Each oOrder As COrderStrategy In aoOrders.Where(Function(o) o.sSource = "Example" AndAlso o.nExitRec - o.nEntryRec >= 8)
+                Dim nRec As Integer = (oOrder.nEntryRec + oOrder.nExitRec) \ 2
+                Dim nX As Integer = CInt(oPicture.XUserToDev(oChart.DP.TBO(nRec), nScale))
+                If nX < 4 OrElse nX >= oImage.Width - 4 Then Continue For
+                ' The Orders block plots the trade over its span from its signal bar: the stop of the
+                ' strategy's first fill in that span.
+                Dim oFill As COrderStrategy = aoOrders.Where(Function(o) o.sSource = "Example" AndAlso o.nEntryRec >= oOrder.nSigEntryRec AndAlso o.nEntryRec <= oOrder.nExitRec).OrderBy(Function(o) o.nEntryRec).First()
+                Dim fLevel As Single = oFill.fEntryValue * If(oFill.bLong, 0.98F, 1.02F)
+                Dim nY As Integer = CInt(oPicture.YUserToDev(fLevel, nScale))
+                ' A line across the bar (the bars' own red is upright).
+                Assert.True(Enumerable.Range(nY - 2, 5).Any(Function(y) y >= 0 AndAlso y < oImage.Height AndAlso Enumerable.Range(nX - 4, 9).All(Function(x) (oImage.GetPixel(x, y).ToArgb And &HFFFFFF) = nColor)),
+                            "trade " & oOrder.nEntryRec & "-" & oOrder.nExitRec & ": no stop at " & fLevel)
+                nChecked += 1
+            Next
+            Assert.True(nChecked >= 2, "trades checked: " & nChecked)
+            Assert.Equal(sErrors, LoggedErrors())
+        Finally
+            ChartMouseTests.CloseChart(oWindow)
+            Manager().Delete("Stops")
         End Try
     End Sub
 

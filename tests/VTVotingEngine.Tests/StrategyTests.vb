@@ -172,8 +172,9 @@ Public Class StrategyTests
 
     ''' <summary>
     ''' The strategy of StrategyOfBlocksRunsOnMadeData under the Orders block "Orders" with only
-    ''' its N-Bar stop on (3 bars): each of BOLC's signals on the made sine wave is voted, and the
-    ''' stop's exit (a signal of neither direction) follows it 3 bars later.
+    ''' its N-Bar stop on (3 bars): each of BOLC's signals on the made sine wave is voted, its order
+    ''' filled the next bar, and the stop's exit (a signal of neither direction) follows it 3 bars
+    ''' later.
     ''' </summary>
     <Fact>
     Public Sub OrdersBlockExitsTheVotedTradesByItsStop()
@@ -222,6 +223,8 @@ Public Class StrategyTests
         Dim asExpected As New List(Of String)
         For i As Integer = 0 To oExpected.NumberOfSignals - 1
             asExpected.Add(CType(oExpected.ArrSignals(i) And &HF, enuSignals).ToString() & "@" & oExpected.ArrRecordNumbers(i))
+            ' The order's fill (the next open) carries its order entry bit.
+            asExpected.Add("enuSignalsNone@" & (oExpected.ArrRecordNumbers(i) + 1))
             asExpected.Add("enuSignalsNone@" & (oExpected.ArrRecordNumbers(i) + 3))
         Next
         Assert.NotNull(oSignals)
