@@ -22,7 +22,11 @@ Partial Public Class CChart
         End If
         If moTemplate Is Nothing OrElse moTemplate.TargetMode = enuTargetMode.enuNone Then Exit Sub
         If Not goSecurity.AuthorizedDynamicTarget Then Exit Sub
+        PlotTargets()
+    End Sub
 
+    ''' <summary>Behind the licence check: the template's targets plotted by a Dynamic Target over the chart's bars.</summary>
+    Private Sub PlotTargets()
         Dim oTarget As New VTIndi110.CDynamicTarget
         With moTemplate
             ' The parameters in the order CDynamicTarget declares them: its preset is the target

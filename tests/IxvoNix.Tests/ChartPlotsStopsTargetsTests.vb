@@ -159,4 +159,54 @@ Public Class ChartPlotsStopsTargetsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Long targets (the Fibonacci method's three) chosen in ACME's template: refused by the
+    ''' dynamic target licence, the chart draws none; behind that check they are drawn from the
+    ''' swing ACME's bars end with (a low of the bars at the swing's bar), at 38, 50 and 62% of the
+    ''' average swing above it.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetsChosenInTheTemplateAreDrawnFromTheBarsBehindTheLicenceCheck()
+        Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
+        Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
+        Dim sErrors As String = LoggedErrors()
+        Try
+            Dim oTemplate As CyraLia.CChartTemplate = EditedCopy(oWindow, "Targets", "tabTargets", Sub(oForm)
+                                                                                                     CType(Ctl(oForm, "optDTLong"), RadioButton).Checked = True
+                                                                                                     CType(Ctl(oForm, "cmbTargetMethod"), ComboBox).SelectedIndex = 0
+                                                                                                     For Each sTarget As String In {"chkTarget1", "chkTarget2", "chkTarget3"}
+                                                                                                         CType(Ctl(oForm, sTarget), CheckBox).Checked = True
+                                                                                                     Next
+                                                                                                 End Sub)
+            Assert.Equal(enuTargetMode.enuLong, oTemplate.TargetMode)
+            Assert.Null(ChartMouseTests.Member(oChart, "moTargetPlot"))
+            ' Behind the licence check: the chart plots the template's targets.
+            GetType(CyraLia.CChart).GetMethod("PlotTargets", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oChart, Nothing)
+
+            Dim oPlot As IOTSystemPlotEx = CType(ChartMouseTests.Member(oChart, "moTargetPlot"), IOTSystemPlotEx)
+            Dim nLong As Integer = CType(oPlot.GetChild, CPlottableBase).ArrLineColor(2)
+            Dim aoLines() As Object = Enumerable.Range(1, oPlot.NumGraphs).Select(Function(i) CObj(oPlot.GetGraph(i))).
+                Where(Function(g) ChartMouseTests.Member(g, "mnType").ToString() = "enuTrendline" AndAlso CInt(ChartMouseTests.Member(g, "mlColor")) = nLong).ToArray()
+            Assert.Equal(3, aoLines.Length)
+            Dim fStartX As Single = CSng(ChartMouseTests.Member(aoLines(0), "mfX1")), fStartY As Single = CSng(ChartMouseTests.Member(aoLines(0), "mfY1"))
+            Assert.All(aoLines, Sub(g) Assert.Equal(fStartX, CSng(ChartMouseTests.Member(g, "mfX1"))))
+            Assert.All(aoLines, Sub(g) Assert.Equal(fStartY, CSng(ChartMouseTests.Member(g, "mfY1"))))
+            ' The start is a low of ACME's bars, the lowest of the bars around it.
+            Dim oDP As CNSDPBase = CType(oChart.DP, CNSDPBase)
+            Dim nStart As Integer = Enumerable.Range(0, oDP.NumRec).Single(Function(r) oChart.DP.TBO(r) = fStartX)
+            Assert.Equal(oDP.Low(nStart), fStartY)
+            Assert.True(Enumerable.Range(Math.Max(0, nStart - 3), Math.Min(oDP.NumRec, nStart + 4) - Math.Max(0, nStart - 3)).All(Function(r) oDP.Low(r) >= fStartY))
+            ' The three targets at 38, 50 and 62% of one swing height above it.
+            Dim afHeights() As Single = aoLines.Select(Function(g) CSng(ChartMouseTests.Member(g, "mfY2")) - fStartY).OrderBy(Function(f) f).ToArray()
+            Dim fSwing As Single = afHeights(1) / 0.5F
+            Assert.True(fSwing > 0)
+            Assert.Equal(0.38F * fSwing, afHeights(0), 3)
+            Assert.Equal(0.62F * fSwing, afHeights(2), 3)
+            Assert.Equal(sErrors, LoggedErrors())
+        Finally
+            ChartMouseTests.CloseChart(oWindow)
+            Manager().Delete("Targets")
+        End Try
+    End Sub
+
 End Class
