@@ -192,6 +192,13 @@ Partial Public Class CVTLaunch
         LoadTimeframes()
         StartOmniData()
 
+        ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
+        ' against them, and join the lists under the PRO licence only, before the chart templates
+        ' load their plots.
+        Dim sBadPlugin As String = moVotingEngineLib.WaitInitVotingEngine()
+        If Len(sBadPlugin) > 0 Then Log("Plug-in not loaded: {0}", sBadPlugin)
+        moIDE.InitCompileGlobals()
+
         ' The chart library: the templates and the easy setups.
         moCoreLib = New CyraLia.CCoreLib
         moCoreLib.InitError(AppPath, LOG_FILE, moBusy, moBusy)
@@ -205,15 +212,10 @@ Partial Public Class CVTLaunch
         goGlobals.goSeasonalityModule = New CyraLia.CSeasonalityModule
         goGlobals.goSeasonalityModule.Initialize(goMainWindow.Handle)
 
-        ' The plug-ins are loaded on a thread of the voting engine's; the user's scripts compile
-        ' against them.
-        Dim sBadPlugin As String = moVotingEngineLib.WaitInitVotingEngine()
-        If Len(sBadPlugin) > 0 Then Log("Plug-in not loaded: {0}", sBadPlugin)
-        ' The scripts the IDE compiles (those compiled at the start too) or deletes join or leave the
-        ' voting engine's lists (the charts' indicators, the systems) and the chart templates.
+        ' The scripts the IDE compiles from now on, or deletes, join or leave the voting engine's
+        ' lists (the charts' indicators, the systems) and the chart templates.
         moIDE.AddVBAScriptNotification(moVotingEngineLib)
         moIDE.AddVBAScriptNotification(moChartTemplateMgr)
-        moIDE.InitCompileGlobals()
         ' The transformation the user chose (its measurements are plug-ins, loaded by now).
         modMain.goTransform.LoadTransform()
 

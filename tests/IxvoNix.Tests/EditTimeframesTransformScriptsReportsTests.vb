@@ -85,6 +85,57 @@ Public Class EditTimeframesTransformScriptsReportsTests
     End Sub
 
     ''' <summary>
+    ''' Behind the PRO licence (the IDE's compile, as the program reaches it): a script indicator
+    ''' ticked in a template's Chart Options is in the template read again from its file, as the
+    ''' start reads the templates once the scripts are compiled; a chart of the template draws it,
+    ''' and the template saved again keeps it.
+    ''' </summary>
+    <Fact>
+    Public Sub ATickedScriptIndicatorIsKeptInItsTemplateAndDrawn()
+        Program.Main()
+        Directory.CreateDirectory(Path.Combine(msDir, "VBA", "Indicators"))
+        File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "BarRange.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
+        Dim sErrors As String = Nothing
+        Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
+        Dim oMgr As CyraLia.CChartTemplateMgr = CType(goChartTemplateManager, CyraLia.CChartTemplateMgr)
+        oMgr.Duplicate(oMgr.GetTemplate("Default", False), "Scripted")
+        Dim oTemplate As CyraLia.CChartTemplate = oMgr.GetTemplate("Scripted", False)
+        Dim oWindow As Object = Nothing
+        Try
+            StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                {"frmChartOptions", Sub(oForm)
+                                        CType(Ctl(oForm, "tabsMain"), TabControl).SelectedTab = CType(Ctl(oForm, "tabIndicators"), TabPage)
+                                        Application.DoEvents()
+                                        Dim oGrid As DataGridView = CType(Ctl(oForm, "tdbIndicators"), DataGridView)
+                                        Dim dtIndicators As DataTable = CType(oGrid.DataSource, DataTable)
+                                        oGrid.Rows(dtIndicators.Rows.IndexOf(dtIndicators.Select("Indicator = 'BarRange'")(0))).Cells("Enabled").Value = True
+                                        CType(Ctl(oForm, "cmdClose"), Button).PerformClick()
+                                    End Sub}},
+                Sub() oMgr.EditTemplate(oTemplate, Path.Combine(msDir, "VelmeVik.otd"), CyraLia.CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode))
+            Dim oLoaded As New CyraLia.CChartTemplate(oTemplate.Path, "Scripted", "Ini", False)
+            oWindow = ChartMouseTests.OpenChart("ACME")
+            Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
+            oChart.Template = oLoaded
+            oChart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
+            Dim oPlot As IOTSystemPlotEx = CType(ChartMouseTests.Member(oChart, "mcolPlots"), IEnumerable).Cast(Of IOTSystemPlotEx)().Single(Function(p) p.ProgID = "VBAIndicator.BarRange")
+            ' Its line: each bar's range.
+            Dim afDrawn() As Single = CType(ChartMouseTests.Member(oPlot.GetGraph(1), "mafValue"), Single())
+            Dim nStart As Integer = CInt(ChartMouseTests.Member(oPlot.GetGraph(1), "mnStartRec"))
+            Dim oDP As CNSDPBase = CType(oChart.DP, CNSDPBase)
+            Assert.True(afDrawn.Length > 100)
+            Assert.All(Enumerable.Range(0, afDrawn.Length), Sub(i) Assert.Equal(oDP.High(nStart + i) - oDP.Low(nStart + i), afDrawn(i), 3))
+            ' Saved again, it stays in the file.
+            oLoaded.Save()
+            Dim oPlots As New CyraLia.CPlotTemplateCollectionCore
+            Call New CyraLia.CChartTemplate(oTemplate.Path, "Scripted", "Ini", False).GetPlots(oPlots)
+            Assert.Contains("VBAIndicator.BarRange", Enumerable.Range(0, oPlots.Count).Select(Function(i) oPlots.Item(i).ProgID))
+        Finally
+            If Not oWindow Is Nothing Then ChartMouseTests.CloseChart(oWindow)
+            oMgr.Delete("Scripted")
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The To Do list's Reports (the process layer's print setup): the report setup opens on the
     ''' strategy's performance summary, whose view shows the analysis' trades.
     ''' </summary>

@@ -50,15 +50,17 @@ Friend Module Program
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
-        Directory.CreateDirectory(Path.Combine(msDir, "VBA"))
+        Directory.CreateDirectory(Path.Combine(msDir, "VBA", "Indicators"))
+        ' A user's indicator script, there before the start.
+        File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "StartRange.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
         If File.Exists(Path.Combine(msOut, "Patterns.otd")) Then File.Copy(Path.Combine(msOut, "Patterns.otd"), Path.Combine(msDir, "Patterns.otd"), True)
         ' The settings start fresh, as on a new installation (the example profile opens).
         File.Delete(Path.Combine(msDir, "VelmeVik.otd"))
         File.Delete(Path.Combine(msDir, "VelmeVik.Log"))
     End Sub
 
-    ''' <summary>The profile's symbols and the titles of the chart windows right after the start.</summary>
-    Friend masStartSymbols() As String, masStartCharts() As String
+    ''' <summary>The profile's symbols and the titles of the chart windows, the indicators offered, right after the start.</summary>
+    Friend masStartSymbols() As String, masStartCharts() As String, masStartIndicators() As String
 
     ''' <summary>The running program's main window (started on first use).</summary>
     Friend Function Main() As IxvoNix.mdiMain
@@ -74,6 +76,7 @@ Friend Module Program
             Dim nSymbols As Integer = goWorld.GetAllSymbols(atSymbols)
             masStartSymbols = If(atSymbols, New tSymbol() {}).Take(nSymbols).Select(Function(t) t.sSymbol).ToArray()
             masStartCharts = OpenForms(Of IxvoNix.frmDirectX)().Where(Function(f) Not TypeOf f Is IxvoNix.mdiMain AndAlso f.Visible).Select(Function(f) f.Text).ToArray()
+            masStartIndicators = VTVotingEngine110.modSDK.gcolAllIndicators.Keys.Cast(Of String)().ToArray()
         End If
         Return moMain
     End Function

@@ -40,4 +40,17 @@ Public Class StartTests
         Assert.True(masStartCharts.Any(Function(s) s.StartsWith("ACME - Acme Made Industries")), LoggedErrors())
     End Sub
 
+    ''' <summary>
+    ''' Without the PRO licence (refused here) the start offers none of the user's scripts: the
+    ''' indicator script there before the start (VBA\Indicators\StartRange.txt) is not among the
+    ''' charts' indicators, as the voting engine adds the scripts only under that licence.
+    ''' </summary>
+    <Fact>
+    Public Sub WithoutThePROLicenceTheStartOffersNoUserScript()
+        Program.Main()
+
+        Assert.Contains("Aroon", masStartIndicators)
+        Assert.DoesNotContain("StartRange", masStartIndicators)
+    End Sub
+
 End Class
