@@ -218,12 +218,12 @@ Friend Class CFocusList
         Next
     End Sub
 
-    ''' <summary>The selected row's symbol (an empty one when none is selected).</summary>
+    ''' <summary>The selected row's symbol, in the row's group (an empty one when none is selected).</summary>
     Friend ReadOnly Property SelectedSymbol() As tSymbol
         Get
             If moGrid Is Nothing OrElse moGrid.CurrentRow Is Nothing Then Return New tSymbol
             Dim tSymbol As tSymbol
-            moMain.ResolveSymbol(CStr(moGrid.CurrentRow.Cells("Symbol").Value), tSymbol)
+            If moMain.ResolveSymbol(CStr(moGrid.CurrentRow.Cells("Symbol").Value), tSymbol) Then tSymbol.sGroup = CStr(moGrid.CurrentRow.Cells("Group").Value)
             Return tSymbol
         End Get
     End Property

@@ -170,9 +170,9 @@ Public Class CWorld
         Return True
     End Function
 
-    ''' <summary>A symbol joins the focus list (its group too, when new); False when it was there already.</summary>
+    ''' <summary>A symbol joins the group in the focus list (the group too, when new); False when it was in that group already (a symbol may stand in several groups).</summary>
     Public Function AddSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As Integer, ByVal sName As String, ByVal sBaseSymbol As String, ByVal sGroup As String, ByVal nTradeSession As Integer, ByVal sDataSource As String, ByVal sDataPath As String, ByRef bGroupAdded As Boolean, ByRef bSymbolAlreadyExists As Boolean, ByVal bUpdateWorld As Boolean) As Boolean Implements IWorld.AddSymbol
-        bSymbolAlreadyExists = ReadSymbols(" WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3]", sSymbol, sCountry, sExchange).Count > 0
+        bSymbolAlreadyExists = ReadSymbols(" WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3]", sSymbol, sCountry, sExchange).Any(Function(t) String.Compare(t.sGroup, If(sGroup, ""), True) = 0)
         If bSymbolAlreadyExists Then Return False
         bGroupAdded = Len(sGroup) > 0 AndAlso Not GroupExists(sGroup)
         Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath], [BaseSymbol], [WatchList]) " &
@@ -182,8 +182,9 @@ Public Class CWorld
         Return True
     End Function
 
+    ''' <summary>The symbol leaves the group (it stays in its other groups).</summary>
     Public Sub RemoveSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As Integer, ByVal sGroup As String, ByVal bUpdateWorld As Boolean) Implements IWorld.RemoveSymbol
-        Query("DELETE FROM [FocusList] WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3]", {sSymbol, sCountry, sExchange}).Execute()
+        Query("DELETE FROM [FocusList] WHERE [Symbol] = [par1] AND [Country] = [par2] AND [ExchangeName] = [par3] AND ([NVIndustry] = [par4] OR ([NVIndustry] Is Null AND [par4] = ''))", {sSymbol, sCountry, sExchange, If(sGroup, "")}).Execute()
         If bUpdateWorld Then UpdateWorld(True)
     End Sub
 

@@ -40,6 +40,8 @@ Public Class GroupsFromServicesTests
         oDB.Execute("INSERT INTO [Lists] ([ListID], [FolderID], [ParentListID], [ListName], [SQLText]) VALUES (7, 1, 7, 'Over 100', '[LastClose] > 100')")
         oDB.Close()
         Converted().mnuFileNewClick(Path.Combine(msDir, "PROFILES", "Scans.vtp"))
+        ' IBM already stands in another group.
+        goWorld.AddSymbol("IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "IBM", "IBM", "Tech", 0, "", "", False, False, False)
         Dim sErrors As String = LoggedErrors()
         ' MarketScans installed (its scans exported), then found by the program's scans manager as at a start.
         Run("MARKETSCANS.exe", """" & sScans & """", True)
@@ -55,6 +57,17 @@ Public Class GroupsFromServicesTests
                                                                        End Sub)
             Assert.Equal({"Over 100"}, asScans)
             Assert.Equal({"IBM", "MSFT"}, GroupSymbols("Scanned"))
+            Assert.Equal({"IBM"}, GroupSymbols("Tech"))
+
+            ' The list's popup > Remove Symbol on IBM's row of the scan's group: IBM leaves that group only.
+            Dim oGrid As DataGridView = CType(Program.Main().Controls.Find("FocusList", True)(0), DataGridView)
+            Dim oRow As DataGridViewRow = oGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Symbol").Value) = "IBM" AndAlso CStr(r.Cells("Group").Value) = "Scanned")
+            GetType(DataGridView).GetMethod("OnCellMouseClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oGrid,
+                {New DataGridViewCellMouseEventArgs(oGrid.Columns("Symbol").Index, oRow.Index, 5, 5, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
+            Item("mnuRemoveGroupOrSymbol").PerformClick()
+            Program.Main().mnuPopupFL.Close()
+            Assert.Equal({"MSFT"}, GroupSymbols("Scanned"))
+            Assert.Equal({"IBM"}, GroupSymbols("Tech"))
             Assert.Equal(sErrors, LoggedErrors())
         Finally
             oScans.Terminate()
@@ -82,6 +95,8 @@ Public Class GroupsFromServicesTests
         goGlobals.goIni.SaveData("Data Settings", "omniData_Username", "trader")
         Try
             Converted().mnuFileNewClick(Path.Combine(msDir, "PROFILES", "ETF.vtp"))
+            ' MSFT, the ETF's largest holding, already stands in another group.
+            goWorld.AddSymbol("MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, "MSFT", "MSFT", "Tech", 0, "", "", False, False, False)
             ChooseWithDialog(Of Form)(Item("mnuPopupAddSymbol"), Sub(f)
                                                                       Controls(f).OfType(Of TextBox)().Single().Text = "XLK"
                                                                       Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
