@@ -63,6 +63,8 @@ Friend Class CFocusList
             oGrid.Columns(sColumn).Width = CInt(goProfileIni.LoadData("ColumnWidths", sColumn, "80"))
         Next
         Dim colStrategies As Dictionary(Of String, Dictionary(Of String, Integer)) = StrategyColumns(oGrid)
+        ' The values are read anew, the OmniVest account's as the server has it now.
+        moMain.ForgetOmniVestAccount()
         Dim sGroup As String = CType(goWorld, CWorld).SelectedGroup
         Dim atSymbols() As tSymbol = Nothing
         goWorld.GetAllSymbols(atSymbols)

@@ -84,13 +84,17 @@ Partial Public Class CVTMain
 
     ''' <summary>
     ''' A value of the focus list's OmniVest columns for the symbol, from the OmniVest account of the
-    ''' user of the data settings (signed in on first use): its open position's shares (OVShares)
+    ''' user of the data settings (signed in on first use, its positions and orders read again each
+    ''' time the focus list reloads its values): its open position's shares (OVShares)
     ''' and side, else its open order's action (OVSignal, the menu's OVPos), the strategy of either
     ''' (OVStrategy).
     ''' </summary>
     Friend Function OmniVestValue(ByVal sColumn As String, ByVal sSymbol As String) As Object
         If moOmniVest Is Nothing AndAlso Not mbOmniVestTried Then ConnectOmniVest()
         If moOmniVest Is Nothing Then Return String.Empty
+        ' While the client signs in again (the server was restarted), the account is unknown.
+        If moOmniVestPositions Is Nothing AndAlso Not moOmniVest.Connected Then Return String.Empty
+        If moOmniVestPositions Is Nothing Then ReadOmniVestAccount()
         Dim oPosition As OmniVest.PositionInfo = moOmniVestPositions.FirstOrDefault(Function(o) String.Compare(o.Symbol.Symbol, sSymbol, True) = 0)
         Dim oOrder As OmniVest.OrderInfo = moOmniVestOrders.FirstOrDefault(Function(o) String.Compare(o.Symbol.Symbol, sSymbol, True) = 0)
         Select Case sColumn
@@ -102,7 +106,7 @@ Partial Public Class CVTMain
         Return If(oStrategy Is Nothing, String.Empty, oStrategy.Name)
     End Function
 
-    ''' <summary>The OmniVest account's open positions and orders (the gateway names the server).</summary>
+    ''' <summary>The sign-in to the OmniVest server (the gateway names the server).</summary>
     Private Sub ConnectOmniVest()
         Dim sUser As String = String.Empty, sPassword As String = String.Empty
         mbOmniVestTried = True
@@ -116,9 +120,26 @@ Partial Public Class CVTMain
             MsgBox(TL("OmniVest: %1", ex.Message), MsgBoxStyle.Exclamation)
             Exit Sub
         End Try
-        moOmniVestPositions = If(oOmniVest.GetOpenPositions(), New List(Of OmniVest.PositionInfo))
-        moOmniVestOrders = If(oOmniVest.GetOpenOrders(), New List(Of OmniVest.OrderInfo))
         moOmniVest = oOmniVest
+    End Sub
+
+    ''' <summary>The OmniVest account's open positions and orders, as the server has them now.</summary>
+    Private Sub ReadOmniVestAccount()
+        Try
+            moOmniVestPositions = If(moOmniVest.GetOpenPositions(), New List(Of OmniVest.PositionInfo))
+            moOmniVestOrders = If(moOmniVest.GetOpenOrders(), New List(Of OmniVest.OrderInfo))
+        Catch ex As Exception
+            ' The server went away (the client signs in again by itself): nothing is known until the next reload.
+            Log("OmniVest: {0}", ex.Message)
+            moOmniVestPositions = New List(Of OmniVest.PositionInfo)
+            moOmniVestOrders = New List(Of OmniVest.OrderInfo)
+        End Try
+    End Sub
+
+    ''' <summary>The focus list reloads its values: the OmniVest account is read again at its next value.</summary>
+    Friend Sub ForgetOmniVestAccount()
+        moOmniVestPositions = Nothing
+        moOmniVestOrders = Nothing
     End Sub
 
     ''' <summary>The OmniVest connection ended (its keep-alive thread would keep the program running).</summary>

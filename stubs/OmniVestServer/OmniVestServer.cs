@@ -5,8 +5,8 @@
 // answers the server's version and the lowest client version it takes (11.3.36.0, or the one given
 // at the start); a login without a user name is refused; a named user gets a customer number and
 // one trading account of its name, with the strategies it follows and the open positions and orders
-// OmniVestServer.xml lists for the user (beside the program; none when not listed). It publishes
-// nothing.
+// OmniVestServer.xml lists for the user (beside the program; none when not listed), as the file
+// has them at each request (the account changes while the server runs). It publishes nothing.
 // A refusal comes back as a fault, not inside a result (Mono cannot write a FaultException
 // there), and with its text (which Mono sends only with IncludeExceptionDetailInFaults).
 using System;
@@ -50,7 +50,7 @@ namespace OmniVestServerStandIn
         const string SERVER_VERSION = "11.3.36.0";
 
         readonly string msRequiredVersion;
-        readonly XElement moData;
+        readonly string msDataFile;
         readonly Dictionary<string, int> moCustomers = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase);
         readonly Dictionary<string, string> moLogins = new Dictionary<string, string>();
 
@@ -58,17 +58,18 @@ namespace OmniVestServerStandIn
         public OmniVestService(string sRequiredVersion, string sDataFile)
         {
             msRequiredVersion = sRequiredVersion;
-            moData = File.Exists(sDataFile) ? XElement.Load(sDataFile) : new XElement("OmniVestServer");
+            msDataFile = sDataFile;
         }
 
-        /// <summary>The data of the signed-in user's account.</summary>
+        /// <summary>The data of the signed-in user's account, as the file has it now.</summary>
         IEnumerable<XElement> Account(string sElement)
         {
             string sUser;
             lock (moLogins)
                 if (!moLogins.TryGetValue(OperationContext.Current.SessionId, out sUser))
                     throw new FaultException("Not logged in.");
-            return moData.Elements("Account").Where(o => string.Equals((string)o.Attribute("User"), sUser, StringComparison.OrdinalIgnoreCase)).Elements(sElement);
+            XElement oData = File.Exists(msDataFile) ? XElement.Load(msDataFile) : new XElement("OmniVestServer");
+            return oData.Elements("Account").Where(o => string.Equals((string)o.Attribute("User"), sUser, StringComparison.OrdinalIgnoreCase)).Elements(sElement);
         }
 
         static SymbolInfo Symbol(XElement oItem)

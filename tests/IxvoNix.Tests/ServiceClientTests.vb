@@ -203,6 +203,13 @@ Public Class ServiceClientTests
 
             Dim oRow As DataGridViewRow = ACME()
             Assert.Equal({"300", "Long", "Made Momentum"}, {"OVShares", "OVSignal", "OVStrategy"}.Select(Function(s) CStr(oRow.Cells(s).Value)).ToArray())
+
+            ' The account changes on the server: the list's values reloaded (a column removed and added) show it.
+            File.WriteAllText(Path.Combine(msDir, "OmniVestServer.xml"), "<OmniVestServer><Account User=""trader""><Strategy Id=""7"" Name=""Made Momentum""/>" &
+                              "<Position Strategy=""7"" Symbol=""ACME"" Quantity=""-200"" EntryPrice=""29.5""/></Account></OmniVestServer>")
+            Converted().mnuPopupColumnsOVSharesClick()
+            Converted().mnuPopupColumnsOVSharesClick()
+            Assert.Equal({"-200", "Short"}, {"OVShares", "OVSignal"}.Select(Function(s) CStr(ACME().Cells(s).Value)).ToArray())
         Finally
             Converted().mnuPopupColumnsOVSharesClick()
             Converted().mnuPopupColumnsOVSignalClick()
