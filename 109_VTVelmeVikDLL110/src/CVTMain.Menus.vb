@@ -182,6 +182,7 @@ Partial Public Class CVTMain
     ''' <summary>The geometry scan servers (the measures of the symbols' shapes and clocks) are enabled, or disabled.</summary>
     Private Sub SetGeometryServer(ByVal bEnable As Boolean)
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", bEnable)
+        goGlobals.GeometryServer = bEnable
         If bEnable Then ConnectGeometryServer() Else DisconnectGeometryServer()
         RefreshFocusList()
     End Sub

@@ -78,6 +78,8 @@ Partial Public Class CVTMain
         moUI.InitializeProfileList()
         moUI.InitializeTestMenus(asTestProgIDs)
         moUI.mnuTestVisible = goGlobals.AutoTesting OrElse goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "TestMenu", False)
+        ' The geometry servers as the user left them (Tools or the leading indicator's popup).
+        goGlobals.GeometryServer = goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", False)
         ' The licence has no flag of its own for the club, the trade throttle and CPRM 6: closed.
         moUI.UpdateMenuStatus(goGlobals.GeometryServer, oSecurity.AuthorizedFulcrum, False, oSecurity.AuthorizedMoneyZone, False,
                               oSecurity.AuthorizedTradeScope, oSecurity.AuthorizedDalveDex, oSecurity.AuthorizedETFTrader, oSecurity.AuthorizedOptionsModule, oSecurity.AuthorizedDynamicTarget,
@@ -95,6 +97,7 @@ Partial Public Class CVTMain
         mbInitialized = True
         ' The charts first: opening them loads their symbols' bars, whose last values the list shows.
         OpenProfileCharts()
+        If goGlobals.GeometryServer Then ConnectGeometryServer()
         RefreshFocusList()
         Return True
     End Function

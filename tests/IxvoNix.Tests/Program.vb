@@ -26,7 +26,7 @@ Friend Module Program
         End Using
     End Sub
 
-    Private Sub CopyFolder(ByVal sFrom As String, ByVal sTo As String)
+    Friend Sub CopyFolder(ByVal sFrom As String, ByVal sTo As String)
         Directory.CreateDirectory(sTo)
         For Each sFile As String In Directory.GetFiles(sFrom)
             File.Copy(sFile, Path.Combine(sTo, Path.GetFileName(sFile)), True)

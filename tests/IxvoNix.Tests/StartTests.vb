@@ -40,4 +40,36 @@ Public Class StartTests
         Assert.True(masStartCharts.Any(Function(s) s.StartsWith("ACME - Acme Made Industries")), LoggedErrors())
     End Sub
 
+    ''' <summary>
+    ''' The geometry servers left on ([Options] GeometryServer, as Tools or the leading indicator's
+    ''' popup saves it) are on again at the next start: the program, started from a copy of its
+    ''' folder, connects to the geometry gateway of its server settings (a listener here).
+    ''' </summary>
+    <Fact>
+    Public Sub TheGeometryServersLeftOnConnectAtTheStart()
+        Dim sRun As String = IO.Path.Combine(IO.Path.GetTempPath(), "start-" & Guid.NewGuid().ToString("N"))
+        Dim sOut As String = IO.Path.Combine(sRun, "out")
+        CopyFolder(IO.Path.GetFullPath(IO.Path.Combine(msDir, "..", "..", "..", "..", "out")), sOut)
+        Dim oListener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        oListener.Start()
+        CIni.SaveStringToIni(IO.Path.Combine(sOut, "Database", "VTWeb.INI"), "ServerScans", "SRV1", "127.0.0.1")
+        CIni.SaveStringToIni(IO.Path.Combine(sOut, "Database", "VTWeb.INI"), "ServerScans", "PORT1", CStr(CType(oListener.LocalEndpoint, Net.IPEndPoint).Port))
+        Using oIni As New CIni(IO.Path.Combine(sOut, "VelmeVik.otd"), "Ini")
+            oIni.SaveData("Options", "GeometryServer", True)
+        End Using
+        Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(sOut, "IxvoNix.exe") & """") With {.UseShellExecute = False}
+        oStart.EnvironmentVariables("MONO_IOMAP") = "all"
+        oStart.EnvironmentVariables("MONO_ENV_OPTIONS") = "--debug"
+        oStart.EnvironmentVariables("MONO_REGISTRY_PATH") = IO.Path.Combine(sRun, "registry")
+        Dim oProgram As Process = Process.Start(oStart)
+        Try
+            Assert.True(oListener.AcceptTcpClientAsync().Wait(TimeSpan.FromMinutes(2)), "no connection to the geometry gateway")
+        Finally
+            oProgram.Kill()
+            oProgram.WaitForExit()
+            oListener.Stop()
+            IO.Directory.Delete(sRun, True)
+        End Try
+    End Sub
+
 End Class
