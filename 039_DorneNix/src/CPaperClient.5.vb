@@ -467,7 +467,7 @@ Partial Public Class CPaperClient
         ' shares one position manager.
         oPositionManager = mcolOpenPositions.Position(oOrder.AccountName, oOrder.UnderlyerSymbol, oOrder.UnderlyerCountry, oOrder.UnderlyerExchange, oOrder.UnderlyerSymbolType)
         ' This clone is overwritten with each leg's symbol, action, quantity and contract in
-        ' turn; the caller's order is not changed here.
+        ' turn; the caller's order takes only the reason of a refusal from it.
         oOriginalOrder = oOrder.Clone
 
         ReDim adFillPrice(adClosePrice.Length - 1)
@@ -564,6 +564,7 @@ Partial Public Class CPaperClient
         If oOrder.MultiLeg Then
             If Not CheckSufficientFunds(oOriginalOrder, asSymbols, anSymbolTypes, anOrderActions, _
                 oDP, nRec, adFillPrice, adFillPrice2) Then
+                oOrder.Message = oOriginalOrder.Message
                 Return False
             End If
         End If
@@ -602,6 +603,7 @@ Partial Public Class CPaperClient
             End If
         Next nIndex
 
+        If Not bSucceed Then oOrder.Message = oOriginalOrder.Message
         Return bSucceed
     End Function
 

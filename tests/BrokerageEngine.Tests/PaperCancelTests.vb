@@ -80,4 +80,20 @@ Public Class PaperCancelTests
         Assert.Equal(IOrder.enuOrderEvent.enuOrderRejected, oClient.HistOrderCollection.Orders(0).OrderEvent)
     End Sub
 
+    <Fact>
+    Public Sub AMarketOrderBeyondTheBuyingPowerHandsBackTheReason()
+        ' The market trades round the clock: the order is executed (refused) at once.
+        Dim oMarket As New CMadeMarket(Date.Today, True)
+        oMarket.AddStock("ACME", 20, 21, 22)
+        Dim oClient As IBrokerClient = PaperTradingTests.ConnectedPaperBroker(NewBrokerageDB(), oMarket)
+        PaperTradingTests.OpenAccount(oClient, "Practice")
+        Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuDay,
+            .sOrderRoute = "Default", .fQuantity = 5000000, .dLastPrice = 22, .sAccountName = "Practice"}
+        Dim sToken As String = ""
+        Assert.False(oClient.PlaceOrder(oDetails, sToken, Nothing))
+        Assert.Equal("Insufficent funds to execute order.", sToken)
+        Assert.Equal(IOrder.enuOrderEvent.enuOrderRejected, oClient.HistOrderCollection.Orders(0).OrderEvent)
+    End Sub
+
 End Class
