@@ -80,8 +80,10 @@ Friend Partial Class CLabControl
         znOMI.CommissionOptionsPerContract = 0.05
         znOMI.CommissionOptionsPerTrade = 0
 
-        ' Reset so the first PrivoTraAutoTrade call of the new session only records its date.
+        ' Reset so the first PrivoTraAutoTrade call of the new session only records its date, and
+        ' the new session's first bar is analysed also where the last session analysed that date.
         mdLastThrottleDate = #1/1/1970#
+        mdLastLabDate = #1/1/1970#
         moPaperClient.Connect("", "", "", "", 1, 0, "", "", 0, 0, "", "", "", "", False, "")
         ' Fulcrums and every account are cleared before the lab account is added, so nothing from
         ' a previous session is carried over.

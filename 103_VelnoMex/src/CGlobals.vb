@@ -36,10 +36,12 @@ Public Class CGlobals
     Public PFCalculationPrice As Integer
 
     ''' <summary>
-    ''' The program's present: the market date the trade-period manager holds while it is fixed
-    ''' (lab, game and simulation runs), else the clock.
+    ''' The program's present: in the lab mode the lab's bar (LabMarketDate, the date the lab mode's
+    ''' charts and statistics are drawn to), else the market date the trade-period manager holds
+    ''' while it is fixed (game and simulation runs), else the clock.
     ''' </summary>
     Public Function OT_Now() As Date
+        If Mode = enuMode.LAB_MODE AndAlso mdLabMarketDate > Date.MinValue Then Return mdLabMarketDate
         If goTradePeriodMgr IsNot Nothing AndAlso goTradePeriodMgr.FixedMarketDate Then
             Return goTradePeriodMgr.MarketDate
         End If

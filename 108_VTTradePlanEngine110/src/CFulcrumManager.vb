@@ -7,6 +7,7 @@ Imports System.Collections.Generic
 ''' </summary>
 Public Class CFulcrumManager
     Implements IFulcrumManager
+    Implements INSAnalyzeNotify
 
     Private ReadOnly moBrokerageDB As DAO.Database
     Private ReadOnly msBroker As String
@@ -379,6 +380,24 @@ Public Class CFulcrumManager
     Public Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IFulcrumManager.CloseEditSession
     End Sub
     Public Sub CloseAnyEditSession() Implements IFulcrumManager.CloseAnyEditSession
+    End Sub
+
+    Public ReadOnly Property Name() As String Implements INSAnalyzeNotify.Name
+        Get
+            Return "FulcrumManager_" & msBroker
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The lab's bar (088 CLabControl AdvanceBar) for the chart's fulcrums: nothing in this program
+    ''' trades a chart's fulcrum on a bar yet (AnalyzeFulcrum serves only the strategies' Fulcrum
+    ''' block, 084 CBlockFulcrum), so the bar has nothing to run here.
+    ''' </summary>
+    Public Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPrevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
+    End Sub
+    Public Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByRef tPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern
+    End Sub
+    Public Sub NotifyThrottle() Implements INSAnalyzeNotify.NotifyThrottle
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -886,8 +886,13 @@ Partial Public Class CTradePlanManager
     Public Sub RefreshTradeThrottle(ByVal bUpdateMarketState As Boolean) Implements ITradePlanManager.RefreshTradeThrottle
         If moThrottle IsNot Nothing Then moThrottle.RefreshUI(bUpdateMarketState)
     End Sub
-    ''' <summary>Nothing to start: only the broker's lab session (088 CLabControl) calls it, and nothing in the program starts that.</summary>
+    ''' <summary>
+    ''' A new lab session (088 CLabControl) deleted the lab client's accounts with their positions
+    ''' and plans: the throttle trades and baskets its connect took back from those positions go too.
+    ''' </summary>
     Public Sub StartLabSession() Implements ITradePlanManager.StartLabSession
+        mcolThrottleTrades.Clear()
+        mcolBaskets.Clear()
     End Sub
     ''' <summary>The program's one quick trade window, shared by every manager as the throttle is.</summary>
     Private Shared mfrmQuickTrade As frmQuickTrade

@@ -12,6 +12,7 @@ Partial Public Class CTradePlanManager
     Implements ITradePlanManager
     Implements IOTDataNotifyTicks
     Implements IOrderEventsNotify
+    Implements INSAnalyzeNotify
 
     Private Const TRADE_PLANS_TABLE As String = "TradePlans"
 
@@ -499,7 +500,7 @@ Partial Public Class CTradePlanManager
         Next
     End Sub
 
-    Public ReadOnly Property Name() As String Implements IOTDataNotifyTicks.Name, IOrderEventsNotify.Name
+    Public ReadOnly Property Name() As String Implements IOTDataNotifyTicks.Name, IOrderEventsNotify.Name, INSAnalyzeNotify.Name
         Get
             Return "TradePlanManager_" & msBroker
         End Get
@@ -513,6 +514,29 @@ Partial Public Class CTradePlanManager
                 ProcessPlan(oPlan, afTicks(afTicks.Length - 1))
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' A bar of the symbol closed (the lab's next bar, the portfolio's update): its running plans
+    ''' are worked at the close of their bar now (the lab's present in the lab mode).
+    ''' </summary>
+    Public Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPrevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
+        Dim nRec As Integer, dDate As Date, dClose As Double
+        For Each oPlan As ITradePlan In New List(Of ITradePlan)(mcolPlans.Values)
+            If Not oPlan.Completed AndAlso String.Equals(oPlan.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase) AndAlso oPlan.SymbolType = nSymbolType Then
+                moDataManager.GetLastBarInfo(PlanDP(oPlan), True, nRec, dDate, dClose)
+                If dClose > 0 Then ProcessPlan(oPlan, dClose)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The plans have no pattern rules (PrivoTraUsesSignalsOrPatterns), as the paper client's votes have none.</summary>
+    Public Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByRef tPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern
+    End Sub
+
+    ''' <summary>The lab's bar for the throttle (088 CLabControl PrivoTraAutoTrade): the open throttle trades by itself, as its auto-trade box says.</summary>
+    Public Sub NotifyThrottle() Implements INSAnalyzeNotify.NotifyThrottle
+        If moThrottle IsNot Nothing Then moThrottle.AutoTrade(True)
     End Sub
 
     ''' <summary>A fill or a cancel of one of the plans' orders works its plan.</summary>

@@ -498,12 +498,35 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuPopupPlaybackLabmodeClick() Implements IVTMDIMain.mnuPopupPlaybackLabmodeClick
-        ' The lab mode: the market replayed from a date (the simulation's dates chosen first).
-        Dim oForm As New CyraLia.frmLabModeBegin
-        ' The simulation starts where the last one started (a year back the first time: an unset date is out of the pickers' range).
-        oForm.Initialize(False, "", If(goGlobals.LabModeStartDate = Date.MinValue, Today.AddYears(-1), goGlobals.LabModeStartDate), Today, goWorld.IsRTProfile)
-        If ShowDialogForm(oForm) <> DialogResult.OK Then Exit Sub
-        goGlobals.Mode = If(goGlobals.Mode = enuMode.LAB_MODE, enuMode.REAL_MODE, enuMode.LAB_MODE)
+        ' The lab mode: the market replayed from a date on the broker's lab account, bar by bar as
+        ' the playback steps (the simulation's dates chosen first); chosen again, it ends.
+        Dim oLab As ILabControl = goBrokerManager.LabControl
+        Dim bCancel, bContinue As Boolean, dStart, dEnd As Date
+        If goGlobals.Mode = enuMode.LAB_MODE Then
+            oLab.EndLabSession()
+            goGlobals.Mode = enuMode.REAL_MODE
+            mnuPopupPlaybackStopClick()
+        Else
+            Dim oForm As New CyraLia.frmLabModeBegin
+            ' The simulation starts where the last one started (a year back the first time: an unset
+            ' date is out of the pickers' range); one started in this run may be continued.
+            oForm.Initialize(goGlobals.LabModeStartDate <> Date.MinValue, If(goGlobals.LabModeStartDate = Date.MinValue, "", TL("Started %1, at %2", goGlobals.LabModeStartDate.ToShortDateString(), goGlobals.LabMarketDate.ToShortDateString())),
+                             If(goGlobals.LabModeStartDate = Date.MinValue, Today.AddYears(-1), goGlobals.LabModeStartDate), Today, goWorld.IsRTProfile)
+            If ShowDialogForm(oForm) <> DialogResult.OK Then Exit Sub
+            oForm.GetValues(bCancel, bContinue, dStart, dEnd)
+            goGlobals.Mode = enuMode.LAB_MODE
+            If bContinue Then
+                oLab.ContinueLabSession()
+            Else
+                goGlobals.LabModeStartDate = dStart
+                goGlobals.LabModeEndDataDate = dEnd
+                goGlobals.LabMarketDate = dStart
+                ' The lab account (SimulationMode) opens with 50,000, as the paper broker reopens an
+                ' account it resets (039 CPaperClient ResetAccount): no setting names the lab's capital.
+                oLab.StartLabSession(SyvaNo.CAccountDatabase.LabModeAccountName, dStart, 50000)
+            End If
+            goWorld.UpdateWorld(True)
+        End If
         CType(moUI, IVTMDIMainUIPopup).mnuPopupPlaybackLabmodeChecked = goGlobals.Mode = enuMode.LAB_MODE
         moUI.EnableMenusForLabmode(goGlobals.Mode <> enuMode.LAB_MODE)
     End Sub
@@ -1097,18 +1120,24 @@ Partial Public Class CVTMain
         Dim oChart As IGalmeLia = If(moActive Is Nothing, Nothing, CType(moActive.Chart, IGalmeLia))
         If oChart Is Nothing OrElse oChart.DP Is Nothing OrElse oChart.DP.NumRec = 0 Then Exit Sub
         Dim oDP As IOTDP = oChart.DP
+        ' In the lab mode the playback goes on from the lab's present up to the session's end date.
+        Dim bLab As Boolean = goGlobals.Mode = enuMode.LAB_MODE
+        If bLab Then mdPlaybackDate = goGlobals.LabMarketDate
         Dim nRec As Integer = If(mdPlaybackDate = Date.MinValue, Math.Max(0, oDP.NumRec - 1 - oChart.NumRec), oDP.FindRecordByDate(mdPlaybackDate) + 1)
-        If nRec < 0 OrElse nRec >= oDP.NumRec Then
+        If nRec < 0 OrElse nRec >= oDP.NumRec OrElse (bLab AndAlso oDP.Date(nRec) > goGlobals.LabModeEndDataDate) Then
             mnuPopupPlaybackStopClick()
             moUI.tmrAnimationEnabled = False
             Exit Sub
         End If
         mdPlaybackDate = oDP.Date(nRec)
+        If bLab Then goGlobals.LabMarketDate = mdPlaybackDate
         Dim bHistoryBar As Boolean = goGlobals.goIni.LoadData("Options", "UseHistoryBar", False)
         For Each oWindow As CChartWindow In mcolWindows.Values
             If bHistoryBar Then oWindow.Chart.HistoryBarDate = mdPlaybackDate Else oWindow.Chart.RightDate = mdPlaybackDate
             oWindow.Render()
         Next
+        ' The bar shown is the lab's next: the lab account's orders, plans and throttle work on it.
+        If bLab Then goBrokerManager.LabControl.AdvanceBar(goGlobals.MainPeriodicity, goGlobals.MainCompression, False) : goBrokerManager.LabControl.PrivoTraAutoTrade()
     End Sub
 
     Public Sub mnuPopupPlaybackStartGameModeClick() Implements IVTMDIMain.mnuPopupPlaybackStartGameModeClick
