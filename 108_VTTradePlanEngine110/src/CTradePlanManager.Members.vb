@@ -507,9 +507,8 @@ Partial Public Class CTradePlanManager
     End Function
 
     Public Function GetBasketID(ByVal sBroker As String, ByVal oPosition As IPosition) As String Implements ITradePlanManager.GetBasketID
-        Dim sID As String = ""
-        If Not mcolBaskets.TryGetValue(PositionKey(sBroker, oPosition), sID) Then Return ""
-        Return sID
+        Dim sID As String = Nothing
+        Return If(mcolBaskets.TryGetValue(PositionKey(sBroker, oPosition), sID), sID, "")
     End Function
 
     Public Function IsThrottleTrade(ByVal sBroker As String, ByVal oPosition As IPosition) As Boolean Implements ITradePlanManager.IsThrottleTrade

@@ -33,7 +33,7 @@ Public Class ChartPlotsStopsTargetsTests
     ''' A copy of the Default template (the shipped one is left as it is), shown by the chart and
     ''' edited in Chart Options by oEdit, which then closes them.
     ''' </summary>
-    Private Shared Function EditedCopy(ByVal oWindow As Object, ByVal sName As String, ByVal sTab As String, ByVal oEdit As Action(Of Form)) As CyraLia.CChartTemplate
+    Friend Shared Function EditedCopy(ByVal oWindow As Object, ByVal sName As String, ByVal sTab As String, ByVal oEdit As Action(Of Form)) As CyraLia.CChartTemplate
         Manager().Duplicate(Manager().GetTemplate("Default", False), sName)
         Dim oTemplate As CyraLia.CChartTemplate = Manager().GetTemplate(sName, False)
         Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)

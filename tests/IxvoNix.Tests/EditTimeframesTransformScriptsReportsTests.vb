@@ -98,22 +98,14 @@ Public Class EditTimeframesTransformScriptsReportsTests
         Dim sErrors As String = Nothing
         Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
         Dim oMgr As CyraLia.CChartTemplateMgr = CType(goChartTemplateManager, CyraLia.CChartTemplateMgr)
-        oMgr.Duplicate(oMgr.GetTemplate("Default", False), "Scripted")
-        Dim oTemplate As CyraLia.CChartTemplate = oMgr.GetTemplate("Scripted", False)
-        Dim oWindow As Object = Nothing
+        Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
         Try
-            StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
-                {"frmChartOptions", Sub(oForm)
-                                        CType(Ctl(oForm, "tabsMain"), TabControl).SelectedTab = CType(Ctl(oForm, "tabIndicators"), TabPage)
-                                        Application.DoEvents()
-                                        Dim oGrid As DataGridView = CType(Ctl(oForm, "tdbIndicators"), DataGridView)
-                                        Dim dtIndicators As DataTable = CType(oGrid.DataSource, DataTable)
-                                        oGrid.Rows(dtIndicators.Rows.IndexOf(dtIndicators.Select("Indicator = 'BarRange'")(0))).Cells("Enabled").Value = True
-                                        CType(Ctl(oForm, "cmdClose"), Button).PerformClick()
-                                    End Sub}},
-                Sub() oMgr.EditTemplate(oTemplate, Path.Combine(msDir, "VelmeVik.otd"), CyraLia.CChartTemplateMgr.enuTemplateCategory.enuDefault, goGlobals.Mode))
+            Dim oTemplate As CyraLia.CChartTemplate = ChartPlotsStopsTargetsTests.EditedCopy(oWindow, "Scripted", "tabIndicators", Sub(oForm)
+                                                                                                                               Dim oGrid As DataGridView = CType(Ctl(oForm, "tdbIndicators"), DataGridView)
+                                                                                                                               Dim dtIndicators As DataTable = CType(oGrid.DataSource, DataTable)
+                                                                                                                               oGrid.Rows(dtIndicators.Rows.IndexOf(dtIndicators.Select("Indicator = 'BarRange'")(0))).Cells("Enabled").Value = True
+                                                                                                                           End Sub)
             Dim oLoaded As New CyraLia.CChartTemplate(oTemplate.Path, "Scripted", "Ini", False)
-            oWindow = ChartMouseTests.OpenChart("ACME")
             Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
             oChart.Template = oLoaded
             oChart.ApplyTemplate(True, True, CyraLia.CChartTemplate.enuTemplateUpdate.enuAll)
@@ -130,7 +122,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
             Call New CyraLia.CChartTemplate(oTemplate.Path, "Scripted", "Ini", False).GetPlots(oPlots)
             Assert.Contains("VBAIndicator.BarRange", Enumerable.Range(0, oPlots.Count).Select(Function(i) oPlots.Item(i).ProgID))
         Finally
-            If Not oWindow Is Nothing Then ChartMouseTests.CloseChart(oWindow)
+            ChartMouseTests.CloseChart(oWindow)
             oMgr.Delete("Scripted")
         End Try
     End Sub
