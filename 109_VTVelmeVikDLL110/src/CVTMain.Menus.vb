@@ -183,6 +183,7 @@ Partial Public Class CVTMain
     Private Sub SetGeometryServer(ByVal bEnable As Boolean)
         goGlobals.goIni.SaveData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", bEnable)
         goGlobals.GeometryServer = bEnable
+        UpdateMenuStatus()
         If bEnable Then ConnectGeometryServer() Else DisconnectGeometryServer()
         RefreshFocusList()
     End Sub

@@ -84,8 +84,9 @@ Partial Public Class CVTMain
 
     ''' <summary>
     ''' A value of the focus list's OmniVest columns for the symbol, from the OmniVest account of the
-    ''' user of the data settings (signed in on first use, its positions and orders read again each
-    ''' time the focus list reloads its values): its open position's shares (OVShares)
+    ''' user of the data settings (signed in on first use, and again at each reload of the focus list's
+    ''' values until signed in; its positions and orders read again at each reload): its open
+    ''' position's shares (OVShares)
     ''' and side, else its open order's action (OVSignal, the menu's OVPos), the strategy of either
     ''' (OVStrategy).
     ''' </summary>
@@ -116,8 +117,8 @@ Partial Public Class CVTMain
         Try
             oOmniVest.Connect()
         Catch ex As Exception
+            ' The server is not there (yet): nothing is known until the list's next reload signs in again.
             Log("OmniVest: {0}", ex.Message)
-            MsgBox(TL("OmniVest: %1", ex.Message), MsgBoxStyle.Exclamation)
             Exit Sub
         End Try
         moOmniVest = oOmniVest
@@ -136,8 +137,9 @@ Partial Public Class CVTMain
         End Try
     End Sub
 
-    ''' <summary>The focus list reloads its values: the OmniVest account is read again at its next value.</summary>
+    ''' <summary>The focus list reloads its values: the OmniVest account is read again (signed in again when not signed in) at its next value.</summary>
     Friend Sub ForgetOmniVestAccount()
+        mbOmniVestTried = False
         moOmniVestPositions = Nothing
         moOmniVestOrders = Nothing
     End Sub

@@ -80,10 +80,7 @@ Partial Public Class CVTMain
         moUI.mnuTestVisible = goGlobals.AutoTesting OrElse goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "TestMenu", False)
         ' The geometry servers as the user left them (Tools or the leading indicator's popup).
         goGlobals.GeometryServer = goGlobals.goIni.LoadData(CVTLaunch.INI_SECT_OPTIONS, "GeometryServer", False)
-        ' The licence has no flag of its own for the club, the trade throttle and CPRM 6: closed.
-        moUI.UpdateMenuStatus(goGlobals.GeometryServer, oSecurity.AuthorizedFulcrum, False, oSecurity.AuthorizedMoneyZone, False,
-                              oSecurity.AuthorizedTradeScope, oSecurity.AuthorizedDalveDex, oSecurity.AuthorizedETFTrader, oSecurity.AuthorizedOptionsModule, oSecurity.AuthorizedDynamicTarget,
-                              oSecurity.AuthorizedPrivoTra, oSecurity.AuthorizedTradeEqualizer, False, goGlobals.DalrizaInternal)
+        UpdateMenuStatus()
         moUI.EnableMenus(True, oSecurity.AuthorizedPRO, oSecurity.AuthorizedEliteTrader)
         moUI.SetProfileCaption(goProfile.Name, goProfile.ProfileDatabase, True)
         moUI.UpdateRecentFileList(goProfile.ProfileDatabase)
@@ -101,6 +98,18 @@ Partial Public Class CVTMain
         RefreshFocusList()
         Return True
     End Function
+
+    ''' <summary>
+    ''' The menus of the licence's parts and of the geometry servers' switch (Tools > Disable Geometry
+    ''' Server while they are on), at the start and when the switch changes.
+    ''' </summary>
+    Private Sub UpdateMenuStatus()
+        Dim oSecurity As VTIndi110.CSecurity = moLaunch.moSecurity
+        ' The licence has no flag of its own for the club, the trade throttle and CPRM 6: closed.
+        moUI.UpdateMenuStatus(goGlobals.GeometryServer, oSecurity.AuthorizedFulcrum, False, oSecurity.AuthorizedMoneyZone, False,
+                              oSecurity.AuthorizedTradeScope, oSecurity.AuthorizedDalveDex, oSecurity.AuthorizedETFTrader, oSecurity.AuthorizedOptionsModule, oSecurity.AuthorizedDynamicTarget,
+                              oSecurity.AuthorizedPrivoTra, oSecurity.AuthorizedTradeEqualizer, False, goGlobals.DalrizaInternal)
+    End Sub
 
     ''' <summary>The program's self-tests: the test classes of the libraries by ProgID.</summary>
     Private Function TestProgIDs() As String()

@@ -45,7 +45,7 @@ Public Class ServiceClientTests
     End Sub
 
     Public Sub New()
-        Program.Main()
+        StrategiesToDoListTests.OpenExample()
         Dim nGateway As Integer = FreePort()
         moGateway.Start(nGateway, manPorts)
         WaitForListener(nGateway)
@@ -60,6 +60,7 @@ Public Class ServiceClientTests
             oServer.WaitForExit()
         Next
         moGateway.Stop()
+        StrategiesToDoListTests.BackToDefault()
     End Sub
 
     ''' <summary>A WCF server's stand-in on a free port (the gateway's list sKey names it); its other arguments follow.</summary>
@@ -220,8 +221,35 @@ Public Class ServiceClientTests
     End Sub
 
     ''' <summary>
+    ''' The OmniVest server not yet started at the first sign-in: no message box, the failure logged,
+    ''' the columns empty; once it is started, the list's next reload (a column added) signs in again
+    ''' and shows the account.
+    ''' </summary>
+    <Fact>
+    Public Sub OmniVestColumnsFillOnceTheServerIsStarted()
+        File.WriteAllText(Path.Combine(msDir, "OmniVestServer.xml"), "<OmniVestServer><Account User=""trader""><Strategy Id=""7"" Name=""Made Momentum""/>" &
+                          "<Position Strategy=""7"" Symbol=""ACME"" Quantity=""300"" EntryPrice=""27.4""/></Account></OmniVestServer>")
+        Dim colMessages As New List(Of String), nLog As Integer = ErrorLog().Length
+        Dim oMessages As Timer = MessageBoxes(colMessages)
+        Try
+            Converted().mnuPopupColumnsOVSharesClick()
+            Assert.Equal("", CStr(ACME().Cells("OVShares").Value))
+            Assert.Contains("OmniVest: ", ErrorLog().Substring(nLog))
+
+            StartServer("OmniVestServer.exe", "OmniVestPort")
+            Converted().mnuPopupColumnsBarsClick()
+            Assert.Equal("300", CStr(ACME().Cells("OVShares").Value))
+        Finally
+            oMessages.Dispose()
+            GetType(VTVelmeVikDLL110.CVTMain).GetMethod("DisconnectOmniVest", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Converted(), Nothing)
+        End Try
+        Assert.Empty(colMessages)
+    End Sub
+
+    ''' <summary>
     ''' The leading indicator's popup (on the focus list's leading indicator column) enables the
-    ''' geometry servers of the server settings: ACME's clock, as the servers measure it, shows.
+    ''' geometry servers of the server settings: ACME's clock, as the servers measure it, shows, and
+    ''' Tools offers to disable them until the popup has disabled them.
     ''' </summary>
     <Fact>
     Public Sub LeadingIndicatorShowsTheGeometryServersClock()
@@ -242,12 +270,14 @@ Public Class ServiceClientTests
             oPopup.Items("mnuPopupLeadingIndicatorEnableGeometryServer").PerformClick()
 
             Assert.True(WaitFor(Function() TypeOf ACME().Cells("Comp").Value Is Double AndAlso CDbl(ACME().Cells("Comp").Value) <> 0, 20), LoggedErrors())
+            Assert.True(Program.Main().mnuToolsDisableGeometryServer.Available)
         Finally
             Converted().mnuPopupLeadingIndicatorDisableGeometryServerClick()
             Converted().mnuPopupColumnsCompClick()
             oGeometry.Stop()
         End Try
         Assert.Null(VTProcess110.modMain.goServerScans)
+        Assert.False(Program.Main().mnuToolsDisableGeometryServer.Available)
     End Sub
 
     ''' <summary>
