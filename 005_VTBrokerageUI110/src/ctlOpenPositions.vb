@@ -1373,14 +1373,15 @@ Friend Class ctlOpenPositions
     End Sub
 
     ''' <summary>
-    ''' Only a position already in the table is updated; an unknown one is ignored. Only the entry,
-    ''' price, quantity, P&amp;L and memo fields change. The group flags and IDs keep the values set
-    ''' when the row was added. Grouping totals are recounted, but the grouping rows are not
-    ''' rebuilt.
+    ''' Only a position already in the table is updated; an unknown one is ignored. The entry,
+    ''' price, quantity, P&amp;L and memo fields change, and the basket and throttle the position is
+    ''' in now (a basket trades a symbol held before it, Close Basket leaves that part). Grouping
+    ''' totals are recounted; the grouping rows are rebuilt when a basket or throttle changed.
     ''' </summary>
     Friend Sub UpdateOpenPosition(ByVal oPosition As IPosition)
 
         Dim bVisible As Boolean
+        Dim bRegroup As Boolean
 
         Dim oView As New DataView(mdtPositions)
         With oView
@@ -1397,13 +1398,18 @@ Friend Class ctlOpenPositions
                 oView.Item(0)("Last Price") = oPosition.LastPrice
                 oView.Item(0)("CurrentPL") = oPosition.CurrentPL
                 oView.Item(0)("Memo") = oPosition.Memo
+                bRegroup = Not Equals(oView.Item(0)("Basket"), GetBasketID(oPosition)) OrElse Not Equals(oView.Item(0)("Throttle"), GetThrottleID(oPosition))
+                oView.Item(0)("IsBasket") = moTradePlanManager.IsBasketTrade(moBroker.Broker, oPosition)
+                oView.Item(0)("IsThrottle") = moTradePlanManager.IsThrottleTrade(moBroker.Broker, oPosition)
+                oView.Item(0)("Basket") = GetBasketID(oPosition)
+                oView.Item(0)("Throttle") = GetThrottleID(oPosition)
             Finally
                 If (mnPVScrollValue >= moPVScrollBar.Minimum AndAlso mnPVScrollValue <= moPVScrollBar.Maximum) Then moPVScrollBar.Value = mnPVScrollValue
                 If bVisible Then tdbOpenPositions.ExpandChild()
                 Me.tdbOpenPositions.ResumeLayout()
             End Try
             AddTransactions(oPosition)
-            UpdateGroupedFields()
+            If bRegroup Then UpdateGrouping() Else UpdateGroupedFields()
         End If
 
     End Sub

@@ -19,6 +19,8 @@ Partial Public Class CTradePlanManager
     Private ReadOnly mcolThrottleTrades As New SortedList(Of String, TypeThrottleTrade)
     ''' <summary>The basket of each position that came in one, by CTradePlanUtils.CreateKey.</summary>
     Private ReadOnly mcolBaskets As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The quantity each basket's symbol held before the basket traded it, by the same key.</summary>
+    Private ReadOnly mcolBasketHeld As New Dictionary(Of String, Single)(StringComparer.OrdinalIgnoreCase)
     Private mbPrivoTraAborted As Boolean
 
 #Region "Templates"
@@ -584,8 +586,9 @@ Partial Public Class CTradePlanManager
 
     ''' <summary>
     ''' The basket's trades (Trade Basket of the focus list): each symbol joins the basket before
-    ''' its trade is placed, so that its position is grouped with the basket; market orders stay
-    ''' until filled or the basket is closed. The number placed.
+    ''' its trade is placed, so that its position is grouped with the basket, and the quantity it
+    ''' held before is kept for Close Basket to leave; market orders stay until filled or the
+    ''' basket is closed. The number placed.
     ''' </summary>
     Friend Function TradeBasket(ByVal sBasket As String, ByVal colTrades As List(Of TypeThrottleTrade), ByVal sTemplate As String, ByRef sError As String) As Integer
         Dim nPlaced As Integer
@@ -593,6 +596,7 @@ Partial Public Class CTradePlanManager
         If moBroker Is Nothing Then Return 0
         For Each tTrade As TypeThrottleTrade In colTrades
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
+            If Not mcolBaskets.ContainsKey(sKey) Then mcolBasketHeld(sKey) = HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType))
             mcolBaskets(sKey) = sBasket
             If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
                 nPlaced += 1
@@ -641,12 +645,15 @@ Partial Public Class CTradePlanManager
 
     ''' <summary>
     ''' Closes one basket (or all) in the account: each symbol's unfilled orders are cancelled, its
-    ''' plan taken off and its position closed; a symbol leaves the basket once it holds no position.
+    ''' plan taken off and what the basket bought sold at market (the whole position where nothing
+    ''' was held before); a symbol leaves the basket once it holds no position of the basket's.
     ''' </summary>
     Public Sub CloseBasket(ByVal bAllBaskets As Boolean, ByVal sBasket As String, ByVal sAccount As String) Implements ITradePlanManager.CloseBasket
         Dim sError As String = ""
         Dim asKey() As String
         Dim nType As enuSymbolType
+        Dim oManager As IPositionManager
+        Dim fHeld As Single
         If moBroker Is Nothing Then Exit Sub
         For Each oPair As KeyValuePair(Of String, String) In New List(Of KeyValuePair(Of String, String))(mcolBaskets)
             ' The key as CTradePlanUtils.CreateKey makes it: broker;account;symbol;country;exchange;type.
@@ -655,11 +662,52 @@ Partial Public Class CTradePlanManager
                 nType = CType(CInt(asKey(5)), enuSymbolType)
                 moBroker.CancelOrders(asKey(1), asKey(2), asKey(3), asKey(4), nType, sError)
                 UnapplyTradePlan(asKey(1), asKey(2), asKey(3), asKey(4), nType, sError)
-                If moBroker.OpenPositionCollection Is Nothing OrElse moBroker.OpenPositionCollection.Position(asKey(1), asKey(2), asKey(3), asKey(4), nType) Is Nothing OrElse
-                   moBroker.CloseEntirePosition(asKey(1), asKey(2), asKey(3), asKey(4), nType, True, sError) Then mcolBaskets.Remove(oPair.Key)
+                oManager = OpenPosition(asKey(1), asKey(2), asKey(3), asKey(4), nType)
+                fHeld = 0
+                mcolBasketHeld.TryGetValue(oPair.Key, fHeld)
+                If oManager Is Nothing OrElse (fHeld = 0 AndAlso moBroker.CloseEntirePosition(asKey(1), asKey(2), asKey(3), asKey(4), nType, True, sError)) Then
+                    mcolBaskets.Remove(oPair.Key)
+                ElseIf fHeld <> 0 Then
+                    ' The position held before the basket stays: the symbol leaves the basket
+                    ' before the sale of the rest, so the position keeps no basket grouping.
+                    mcolBaskets.Remove(oPair.Key)
+                    If Not SellBasketPart(oManager.Positions(0), HeldQuantity(oManager) - fHeld, sError) Then mcolBaskets(oPair.Key) = oPair.Value
+                End If
             End If
         Next
     End Sub
+
+    Private Function OpenPosition(ByVal sAccount As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) As IPositionManager
+        If moBroker.OpenPositionCollection Is Nothing Then Return Nothing
+        Return moBroker.OpenPositionCollection.Position(sAccount, sSymbol, sCountry, sExchange, nType)
+    End Function
+
+    Private Shared Function HeldQuantity(ByVal oManager As IPositionManager) As Single
+        If oManager Is Nothing OrElse oManager.NumPositions = 0 Then Return 0
+        Return oManager.Positions(0).AggregateQuantity
+    End Function
+
+    ''' <summary>Sells (a short: covers) fQuantity of the position at market; nothing to sell is done.</summary>
+    Private Function SellBasketPart(ByVal oPosition As IPosition, ByVal fQuantity As Single, ByRef sError As String) As Boolean
+        If fQuantity = 0 Then Return True
+        Dim oDetails As New CTypePlaceOrderDetails
+        oDetails.sAccountName = oPosition.AccountName
+        oDetails.sSymbol = oPosition.Symbol
+        oDetails.nSymbolType = oPosition.SymbolType
+        oDetails.nPeriodicity = oPosition.Periodicity
+        oDetails.nCompression = oPosition.Compression
+        oDetails.nOrderAction = If(fQuantity > 0, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover)
+        oDetails.nOrderType = IOrder.enuOrderType.enuMarket
+        oDetails.nOrderTIF = IOrder.enuTimeInForce.enuGTC
+        oDetails.sOrderRoute = COrderUtils.DefaultRoute
+        oDetails.fQuantity = Math.Abs(fQuantity)
+        oDetails.dLastPrice = oPosition.LastPrice
+        ' The broker hands back the order's token, or on failure the reason in its place.
+        Dim sToken As String = ""
+        If moBroker.PlaceOrder(oDetails, sToken, Nothing) Then Return True
+        sError = sToken
+        Return False
+    End Function
 
     ''' <summary>The broker's numbers of the orders the plans have sent (those that are numbers).</summary>
     Public Function TradeIDs() As List(Of Long) Implements ITradePlanManager.TradeIDs

@@ -161,14 +161,14 @@ Partial Class frmTradePlanEditor
         Me.grdStopParams.AllowUserToDeleteRows = False
         Me.grdStopParams.RowHeadersVisible = False
         Me.grdStopParams.Location = New System.Drawing.Point(168, 278)
-        Me.grdStopParams.Size = New System.Drawing.Size(230, 60)
+        Me.grdStopParams.Size = New System.Drawing.Size(230, 158)
         Me.grdStopParams.Name = "grdStopParams"
         Me.grdStopParams.TabIndex = 13
-        Me.lblNextStep.Location = New System.Drawing.Point(168, 347)
+        Me.lblNextStep.Location = New System.Drawing.Point(168, 445)
         Me.lblNextStep.Size = New System.Drawing.Size(70, 16)
         Me.lblNextStep.Name = "lblNextStep"
         Me.cboNextStep.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cboNextStep.Location = New System.Drawing.Point(240, 344)
+        Me.cboNextStep.Location = New System.Drawing.Point(240, 442)
         Me.cboNextStep.Size = New System.Drawing.Size(158, 21)
         Me.cboNextStep.Name = "cboNextStep"
         Me.cboNextStep.TabIndex = 14
@@ -247,12 +247,12 @@ Partial Class frmTradePlanEditor
         '
         'OK and Cancel
         '
-        Me.cmdOK.Location = New System.Drawing.Point(452, 382)
+        Me.cmdOK.Location = New System.Drawing.Point(452, 442)
         Me.cmdOK.Size = New System.Drawing.Size(90, 24)
         Me.cmdOK.Name = "cmdOK"
         Me.cmdOK.TabIndex = 25
         Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.cmdCancel.Location = New System.Drawing.Point(548, 382)
+        Me.cmdCancel.Location = New System.Drawing.Point(548, 442)
         Me.cmdCancel.Size = New System.Drawing.Size(90, 24)
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.TabIndex = 26
@@ -260,7 +260,7 @@ Partial Class frmTradePlanEditor
         'frmTradePlanEditor
         '
         Me.CancelButton = Me.cmdCancel
-        Me.ClientSize = New System.Drawing.Size(646, 414)
+        Me.ClientSize = New System.Drawing.Size(646, 474)
         Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblName, Me.txtName, Me.lblTarget, Me.cboTarget, Me.lblEntry, Me.cboEntry, Me.lblSide, Me.cboSide, Me.chkCopyLong,
             Me.lblSteps, Me.lstSteps, Me.cmdAddStep, Me.cmdRemoveStep, Me.lblConditions, Me.lstConditions, Me.cmdAddCondition, Me.cmdRemoveCondition,
             Me.lblConditionType, Me.cboConditionType, Me.lblStop, Me.cboStop, Me.grdStopParams, Me.lblNextStep, Me.cboNextStep,

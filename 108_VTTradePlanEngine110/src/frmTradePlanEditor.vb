@@ -86,6 +86,7 @@ Friend Class frmTradePlanEditor
         grdStopParams.Columns.Add("Value", TL("Value"))
         grdStopParams.Columns(0).ReadOnly = True
         grdStopParams.Columns(0).Width = 140
+        grdStopParams.Columns(1).Width = 70
 
         txtName.Text = moTemplate.TemplateName
         cboTarget.SelectedIndex = CInt(moTemplate.Target)
@@ -260,7 +261,7 @@ Friend Class frmTradePlanEditor
             cboStop.SelectedIndex = If(bStop, cboStop.Items.IndexOf(If(oCondition.StopInfo.sName, "")), -1)
             If bStop Then
                 For nIndex As Integer = 0 To oCondition.StopInfo.nNumParams - 1
-                    grdStopParams.Rows.Add(oCondition.StopInfo.asParamNames(nIndex), oCondition.StopInfo.afParamValues(nIndex))
+                    grdStopParams.Rows(grdStopParams.Rows.Add(oCondition.StopInfo.asParamNames(nIndex), oCondition.StopInfo.afParamValues(nIndex))).Tag = nIndex
                 Next
             End If
             cboNextStep.SelectedIndex = Math.Min(oCondition.NextStep, cboNextStep.Items.Count - 1)
@@ -318,17 +319,20 @@ Friend Class frmTradePlanEditor
         ShowCondition()
     End Sub
 
-    ''' <summary>A stop parameter typed in: the stop takes it (or its stored settings, when the stop is not installed).</summary>
+    ''' <summary>
+    ''' A stop parameter typed in: the stop takes it (or its stored settings, when the stop is not
+    ''' installed) as the parameter of its row's Tag, which a sort of the rows leaves with the row.
+    ''' </summary>
     Private Sub grdStopParams_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles grdStopParams.CellValueChanged
         Dim oCondition As ITradeCondition = CurrentCondition()
         Dim fValue As Single
         If mbFilling OrElse oCondition Is Nothing OrElse e.RowIndex < 0 OrElse e.ColumnIndex <> 1 Then Exit Sub
         If Not Single.TryParse(CStr(grdStopParams.Rows(e.RowIndex).Cells(1).Value), fValue) Then Exit Sub
         If oCondition.Stop IsNot Nothing Then
-            oCondition.Stop.ParameterValue(e.RowIndex) = fValue
+            oCondition.Stop.ParameterValue(CInt(grdStopParams.Rows(e.RowIndex).Tag)) = fValue
             oCondition.RefreshStopInfo()
         Else
-            oCondition.StopInfo.afParamValues(e.RowIndex) = fValue
+            oCondition.StopInfo.afParamValues(CInt(grdStopParams.Rows(e.RowIndex).Tag)) = fValue
         End If
     End Sub
 

@@ -121,24 +121,21 @@ Public Class TradePlanJobsTests
         Assert.Equal("", ErrorLog())
     End Sub
 
-    <Fact>
-    Public Sub AStopParameterEnteredWithEnterIsKeptAfterOKAndReopening()
-        Dim oPlans As ITradePlanManager = PaperBroker(New CMadeMarket).TradePlanManager
+    ''' <summary>
+    ''' Edit > Trade Plans > Default > Edit: the condition waits for a stop, whose parameters
+    ''' fnType types in its grid (no new-row line) before OK; the parameters shown when the
+    ''' template is edited again.
+    ''' </summary>
+    Private Shared Function StopParametersTypedAndReopened(ByVal oPlans As ITradePlanManager, ByVal fnType As Action(Of DataGridView)) As String()
         Dim asShown() As String = Nothing
         Dim fnEdit As Action(Of Form) = Sub(f)
                                             CType(Ctl(f, "lvwTemplates"), ListView).FindItemWithText("Default").Selected = True
                                             Click(f, "cmdEdit")
                                         End Sub
-        ' Edit > Trade Plans > Default > Edit: the condition waits for a stop, whose first parameter
-        ' is typed in its grid (one row shown, no new-row line) and entered with Enter.
         Drive("frmTradePlanTemplates", fnEdit,
               "frmTradePlanEditor", Sub(f)
                                         Choose(f, "cboConditionType", 2)
-                                        Dim oGrid As DataGridView = CType(Ctl(f, "grdStopParams"), DataGridView)
-                                        oGrid.CurrentCell = oGrid.Rows(0).Cells(1)
-                                        oGrid.BeginEdit(True)
-                                        oGrid.EditingControl.Text = "3"
-                                        oGrid.EditingControl.PreProcessMessage(Message.Create(oGrid.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+                                        fnType(CType(Ctl(f, "grdStopParams"), DataGridView))
                                         Click(f, "cmdOK")
                                     End Sub,
               "frmTradePlanTemplates", fnEdit,
@@ -149,10 +146,45 @@ Public Class TradePlanJobsTests
               "frmTradePlanTemplates", Sub(f) Click(f, "cmdClose"))
         Dim sError As String = ""
         Assert.True(oPlans.ManageTemplates(True, sError), sError)
-        Assert.Equal({"Threshold 3", "Stop 0", "ATR Period 14", "Maximum Bars 0"}, asShown)
+        Return asShown
+    End Function
+
+    ''' <summary>The current cell's value typed and entered with Enter.</summary>
+    Private Shared Sub TypeAndEnter(ByVal oGrid As DataGridView, ByVal sValue As String)
+        oGrid.BeginEdit(True)
+        oGrid.EditingControl.Text = sValue
+        oGrid.EditingControl.PreProcessMessage(Message.Create(oGrid.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero))
+    End Sub
+
+    <Fact>
+    Public Sub StopParametersReachedWithTheArrowAndEnteredAreKeptAfterOKAndReopening()
+        Dim oPlans As ITradePlanManager = PaperBroker(New CMadeMarket).TradePlanManager
+        ' Each parameter in turn: the Down arrow (the grid's key handling, as its key message
+        ' reaches it) from the one before, its value typed and entered with Enter.
+        Dim asShown() As String = StopParametersTypedAndReopened(oPlans, Sub(oGrid)
+                                                                             oGrid.CurrentCell = oGrid.Rows(0).Cells(1)
+                                                                             For nRow As Integer = 0 To oGrid.RowCount - 1
+                                                                                 If nRow > 0 Then GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oGrid, {New KeyEventArgs(Keys.Down)})
+                                                                                 TypeAndEnter(oGrid, CStr(nRow + 3))
+                                                                             Next
+                                                                         End Sub)
+        Assert.Equal({"Threshold 3", "Stop 4", "ATR Period 5", "Maximum Bars 6"}, asShown)
         ' Read again from its file.
         oPlans.CacheTemplates()
-        Assert.Equal(3.0F, oPlans.TradePlanTemplate("Default").LongPlan.Steps(0).Conditions(0).StopInfo.afParamValues(0))
+        Assert.Equal({3.0F, 4.0F, 5.0F, 6.0F}, oPlans.TradePlanTemplate("Default").LongPlan.Steps(0).Conditions(0).StopInfo.afParamValues.Take(4).ToArray)
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+    <Fact>
+    Public Sub AStopParameterTypedAfterSortingIsSavedToItsParameter()
+        Dim oPlans As ITradePlanManager = PaperBroker(New CMadeMarket).TradePlanManager
+        ' A click on the Value header sorts the rows (ATR Period's 14 last); 7 typed beside ATR Period.
+        Dim asShown() As String = StopParametersTypedAndReopened(oPlans, Sub(oGrid)
+                                                                             oGrid.Sort(oGrid.Columns(1), System.ComponentModel.ListSortDirection.Ascending)
+                                                                             oGrid.CurrentCell = oGrid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "ATR Period").Cells(1)
+                                                                             TypeAndEnter(oGrid, "7")
+                                                                         End Sub)
+        Assert.Equal({"Threshold 2", "Stop 0", "ATR Period 7", "Maximum Bars 0"}, asShown)
         Assert.Equal("", ErrorLog())
     End Sub
 
@@ -249,11 +281,25 @@ Public Class TradePlanJobsTests
         oMarket.AddStock("BETA", 50)
         oMarket.AddStock("CRUX", 10)
         Dim oClient As IBrokerClient = PaperBroker(oMarket)
-        ' A position in no basket beside it: 100 CRUX bought at market.
+        Dim fnTick = Sub(nMinute As Integer)
+                         For Each sSymbol As String In {"ACME", "BETA", "CRUX"}
+                             oMarket.DataManager.Tick(sSymbol, oMarket.DataManager.Series(sSymbol).Close(0), oMarket.Opening.AddMinutes(nMinute))
+                         Next
+                     End Sub
+        ' Positions in no basket before it: 100 CRUX and 100 ACME bought at market, filled at the
+        ' opening; Open Positions is open meanwhile.
         Dim sToken As String = ""
-        Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "CRUX", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
-            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
-            .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 10, .sAccountName = "Practice"}, sToken, Nothing), sToken)
+        For Each sSymbol As String In {"CRUX", "ACME"}
+            Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = sSymbol, .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+                .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+                .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 10, .sAccountName = "Practice"}, sToken, Nothing), sToken)
+        Next
+        fnTick(1)
+        oClient.ShowPositionInfo()
+        Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
+        CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
+        Dim oBaskets As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+        Dim fnRows = Function() Enumerable.Range(0, oBaskets.RowCount).Select(Function(n) String.Join("|", {"Grouping", "Num Longs", "Shares Long", "Value Longs"}.Select(Function(c) CStr(oBaskets.Columns(c).CellValue(n))))).ToArray
         Dim asQuantities() As String = Nothing, sStatus As String = ""
         ' Trade Basket of the focus list's group "Tech": 1,000 for each symbol, at market.
         Drive("frmBasket", Sub(f)
@@ -268,29 +314,24 @@ Public Class TradePlanJobsTests
         Assert.Equal({"ACME 50", "BETA 20"}, asQuantities)
         Assert.Equal("2 of 2 trades of the basket 'Tech' placed in Practice.", sStatus)
 
-        ' Filled at the opening, the positions are the basket's; CRUX's is in none.
-        For Each sSymbol As String In {"ACME", "BETA", "CRUX"}
-            oMarket.DataManager.Tick(sSymbol, oMarket.DataManager.Series(sSymbol).Close(0), oMarket.Opening.AddMinutes(1))
-        Next
-        Dim oPositions As IPositionCollection = oClient.OpenPositionCollection
-        Assert.Equal({"Tech", "Tech", ""}, {"ACME", "BETA", "CRUX"}.Select(Function(s) oClient.TradePlanManager.GetBasketID(oClient.Broker, oPositions.Position("Practice", s, "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0))).ToArray)
+        ' Filled on the next trades, the positions are the basket's; CRUX's is in none.
+        fnTick(2)
+        Dim fnPosition = Function(s As String) oClient.OpenPositionCollection.Position("Practice", s, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+        Assert.Equal({"Tech", "Tech", ""}, {"ACME", "BETA", "CRUX"}.Select(Function(s) oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition(s).Positions(0))).ToArray)
 
-        ' View > Brokerage > Open Positions > Basket: the basket's row, with its symbols' figures.
-        oClient.ShowPositionInfo()
-        Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
-        CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
-        Dim oBaskets As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
-        Dim fnRows = Function() Enumerable.Range(0, oBaskets.RowCount).Select(Function(n) String.Join("|", {"Grouping", "Num Longs", "Shares Long", "Value Longs"}.Select(Function(c) CStr(oBaskets.Columns(c).CellValue(n))))).ToArray
-        Assert.Equal({"Tech|2|70|2000"}, fnRows())
+        ' View > Brokerage > Open Positions > Basket: the basket's row, with its symbols' figures
+        ' (ACME's row, held before, joined it).
+        Assert.Equal({"Tech|2|170|4000"}, fnRows())
 
-        ' Close Basket sells them at their last prices: both sales credited (the cash less CRUX's
-        ' 1,000 alone), the history holding both.
+        ' Close Basket sells what it bought at the last prices: BETA's position and 50 of ACME's,
+        ' the 100 held before staying in no basket; both sales credited, the history holding BETA's.
         oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")
-        Assert.Null(oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
-        Assert.Null(oClient.OpenPositionCollection.Position("Practice", "BETA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Assert.Null(fnPosition("BETA"))
+        Assert.Equal(100.0F, fnPosition("ACME").Positions(0).AggregateQuantity)
+        Assert.Equal("", oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition("ACME").Positions(0)))
         Assert.Empty(fnRows())
-        Assert.Equal({49000.0, 50000.0}, {oClient.AccountCollection.Account("Practice").CurrentCash, oClient.AccountCollection.Account("Practice").CurrentEquity})
-        Assert.Equal({"ACME 20", "BETA 50"}, oClient.HistPositionCollection.PositionsByAccount("Practice").SelectMany(Function(m) m.Positions).Select(Function(p) p.Symbol & " " & p.ExitPrice).OrderBy(Function(s) s).ToArray)
+        Assert.Equal({47000.0, 50000.0}, {oClient.AccountCollection.Account("Practice").CurrentCash, oClient.AccountCollection.Account("Practice").CurrentEquity})
+        Assert.Equal({"BETA 50"}, oClient.HistPositionCollection.PositionsByAccount("Practice").SelectMany(Function(m) m.Positions).Select(Function(p) p.Symbol & " " & p.ExitPrice).OrderBy(Function(s) s).ToArray)
         oClient.Disconnect()
         Assert.Equal("", ErrorLog())
     End Sub
