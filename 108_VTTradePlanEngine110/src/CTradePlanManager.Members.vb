@@ -10,6 +10,7 @@ Partial Public Class CTradePlanManager
     Private Const TEMPLATE_TABLE As String = "TemplateData"
     Private Const INI_SECTION As String = "TradePlans"
     Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultPlan"
+    Private Const INI_SECTION_BASKET_HELD As String = "BasketHeld"
     Private Const DEFAULT_TEMPLATE As String = "Default"
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
@@ -489,6 +490,9 @@ Partial Public Class CTradePlanManager
             sKey = CTradePlanUtils.CreateKey(sBroker, oManager.AccountName, oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType)
             If sGrouping.StartsWith(GROUP_BASKET, StringComparison.OrdinalIgnoreCase) Then
                 mcolBaskets(sKey) = sGrouping.Substring(GROUP_BASKET.Length)
+                Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+                mcolBasketHeld(sKey) = oIni.LoadData(INI_SECTION_BASKET_HELD, sKey, 0.0F)
+                oIni.Dispose()
             ElseIf sGrouping.StartsWith(GROUP_THROTTLE, StringComparison.OrdinalIgnoreCase) Then
                 tTrade = New TypeThrottleTrade
                 tTrade.sBroker = sBroker
@@ -596,7 +600,7 @@ Partial Public Class CTradePlanManager
         If moBroker Is Nothing Then Return 0
         For Each tTrade As TypeThrottleTrade In colTrades
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
-            If Not mcolBaskets.ContainsKey(sKey) Then mcolBasketHeld(sKey) = HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType))
+            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)))
             mcolBaskets(sKey) = sBasket
             If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
                 nPlaced += 1
@@ -681,6 +685,14 @@ Partial Public Class CTradePlanManager
         If moBroker.OpenPositionCollection Is Nothing Then Return Nothing
         Return moBroker.OpenPositionCollection.Position(sAccount, sSymbol, sCountry, sExchange, nType)
     End Function
+
+    ''' <summary>The quantity held before the basket, also in the brokerage settings, where SetGroupings finds it after a restart.</summary>
+    Private Sub SetBasketHeld(ByVal sKey As String, ByVal fHeld As Single)
+        mcolBasketHeld(sKey) = fHeld
+        Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
+        oIni.SaveData(INI_SECTION_BASKET_HELD, sKey, fHeld)
+        oIni.Dispose()
+    End Sub
 
     Private Shared Function HeldQuantity(ByVal oManager As IPositionManager) As Single
         If oManager Is Nothing OrElse oManager.NumPositions = 0 Then Return 0

@@ -323,6 +323,17 @@ Public Class TradePlanJobsTests
         ' (ACME's row, held before, joined it).
         Assert.Equal({"Tech|2|170|4000"}, fnRows())
 
+        ' The program started again: the basket, and what ACME held before it, are read back.
+        oWindow.Close()
+        oClient.Disconnect()
+        oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
+        goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", oClient)
+        oClient.ShowPositionInfo()
+        oWindow = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
+        CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
+        oBaskets = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+        Assert.Equal({"Tech|2|170|4000"}, fnRows())
+
         ' Close Basket sells what it bought at the last prices: BETA's position and 50 of ACME's,
         ' the 100 held before staying in no basket; both sales credited, the history holding BETA's.
         oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")
