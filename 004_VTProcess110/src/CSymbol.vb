@@ -598,8 +598,9 @@ Partial Public Class CSymbol
                 Else
                     mrsDatabase.Fields("Exchange").Value = goTradePeriodMgr.DefaultExchange
                 End If
-                mrsDatabase.Fields("NVIndustry").Value = ""
-                mrsDatabase.Fields("Type").Value = nType
+                ' The symbol's type goes under the name the table's key and the loads read (SymbolType);
+                ' the symbol tables hold no industry (the lists' tables do).
+                mrsDatabase.Fields("SymbolType").Value = nType
                 If Len(Trim(sCountry)) > 0 Then
                     mrsDatabase.Fields("Country").Value = sCountry
                 Else

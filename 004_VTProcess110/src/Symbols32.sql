@@ -3,9 +3,9 @@
 -- CSymbol looks a symbol up in its type's table (see CSymbol.GetSymTable) by the key symbol,
 -- country, exchange and type; futures and currencies take their contract terms from Commodities.
 -- A symbol's analysis reads its own strategies (Strategies, a list split by \), its open position
--- (Pos) and its back-test dates (BTStart, BTEnd) from its row. It lists only the example profile's
--- made stocks ACME and BOLT (PROFILES\Default.vtp, Data\ACME.csv, Data\BOLT.csv), whose analysis
--- reads their rows: a symbol that is not listed keeps CSymbol's defaults.
+-- (Pos) and its back-test dates (BTStart, BTEnd) from its row. It ships with the example profile's
+-- made stocks ACME and BOLT (PROFILES\Default.vtp, Data\ACME.csv, Data\BOLT.csv); a symbol added to a
+-- profile's focus list joins its type's table (109 CWorld.AddSymbol), a stock also AllStocks.
 BEGIN;
 
 CREATE TABLE [Stocks] ([Symbol] TEXT(20) COLLATE NOCASE NOT NULL, [Country] TEXT(10) COLLATE NOCASE NOT NULL, [Exchange] TEXT(50) COLLATE NOCASE NOT NULL, [SymbolType] SMALLINT NOT NULL,

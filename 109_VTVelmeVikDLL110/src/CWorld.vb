@@ -68,8 +68,8 @@ Public Class CWorld
     End Function
 
     ''' <summary>A query of the profile's database, its values given as the parameters [par1], [par2]... in order.</summary>
-    Private Shared Function Query(ByVal sSQL As String, ByVal aoValues() As Object) As DAO.QueryDef
-        Dim oQuery As DAO.QueryDef = goGlobals.gdbProfile.CreateQueryDef("", sSQL)
+    Private Shared Function Query(ByVal sSQL As String, ByVal aoValues() As Object, Optional ByVal oDB As DAO.Database = Nothing) As DAO.QueryDef
+        Dim oQuery As DAO.QueryDef = If(oDB, goGlobals.gdbProfile).CreateQueryDef("", sSQL)
         For nIndex As Integer = 0 To aoValues.Length - 1
             oQuery.Parameters("par" & (nIndex + 1)).Value = aoValues(nIndex)
         Next
@@ -178,6 +178,16 @@ Public Class CWorld
         Query("PARAMETERS [par4] SHORT, [par7] SHORT; INSERT INTO [FocusList] ([Symbol], [Country], [Exchange], [ExchangeName], [Type], [Name], [NVIndustry], [TradeSession], [DataSource], [DataPath], [BaseSymbol], [WatchList]) " &
               "VALUES ([par1], [par2], [par3], [par3], [par4], [par5], [par6], [par7], [par8], [par9], [par10], 0)",
               {sSymbol, sCountry, sExchange, nType, sName, sGroup, nTradeSession, sDataSource, sDataPath, sBaseSymbol}).Execute()
+        ' The symbols database knows each symbol of the focus list (the analysis reads its row there): a new
+        ' one joins its type's table (CSymbol.AddNew, all strategies), a stock also the Stocks list (AllStocks).
+        If Not goGlobals.gdbSymbols Is Nothing Then
+            Using oSymbol As New VTProcess110.CSymbol
+                If oSymbol.AddNew(sSymbol, sName, CType(nType, enuSymbolType), sExchange, sCountry) AndAlso nType = enuSymbolType.enuSymbolTypeStock Then
+                    Query("PARAMETERS [par4] SHORT; INSERT INTO [AllStocks] ([Symbol], [Country], [Exchange], [Type], [Name], [NVIndustry], [TradeSession]) VALUES ([par1], [par2], [par3], [par4], [par5], '', 0)",
+                          {sSymbol, sCountry, sExchange, nType, sName}, goGlobals.gdbSymbols).Execute()
+                End If
+            End Using
+        End If
         If bUpdateWorld Then UpdateWorld(True)
         Return True
     End Function

@@ -43,10 +43,10 @@ Friend Module Program
             If Not File.Exists(sTo) OrElse (Path.GetExtension(sFile) <> ".dll" AndAlso File.GetLastWriteTimeUtc(sFile) > File.GetLastWriteTimeUtc(sTo)) Then File.Copy(sFile, sTo, True)
         Next
         Link(msDir, Path.Combine(msDir, "Dlls"))
-        For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures", "Lists"}
+        For Each sFolder As String In {"Plugins", "SDK", "Bitmaps", "Textures"}
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then Link(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
-        For Each sFolder As String In {"Database", "PROFILES", "Data", "Brokerage", "Results", "VBA", "TradeScope", "EasySetups", Path.Combine("..", "OmniData"), "ChartTemplates"}
+        For Each sFolder As String In {"Database", "PROFILES", "Data", "Lists", "Brokerage", "Results", "VBA", "TradeScope", "EasySetups", Path.Combine("..", "OmniData"), "ChartTemplates"}
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next

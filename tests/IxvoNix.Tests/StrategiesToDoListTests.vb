@@ -130,6 +130,50 @@ Public Class StrategiesToDoListTests
     End Sub
 
     ''' <summary>
+    ''' A symbol added to the focus list (ZETA, ACME's bars in a file of its own) joins the symbols
+    ''' database, so Forced for all analyses it with the others; added again (another group), or one the
+    ''' database holds already (ACME), it is not doubled there.
+    ''' </summary>
+    <Fact>
+    Public Sub ASymbolAddedIsAnalysedAndNotDoubled()
+        OpenExample()
+        Dim sErrors As String = LoggedErrors()
+        File.Copy(Path.Combine(msDir, "Data", "ACME.csv"), Path.Combine(msDir, "Data", "ZETA.csv"), True)
+        Dim bGroup, bExists As Boolean
+        For Each sGroup As String In {"Made", "Twice"}
+            For Each sSymbol As String In {"ZETA", "ACME"}
+                goWorld.AddSymbol(sSymbol, "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, sSymbol, sSymbol, sGroup, 0, "CSV", "Data\" & sSymbol & ".csv", bGroup, bExists, True)
+            Next
+        Next
+        WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                        {"frmToDoList", Sub(oForm)
+                                            CType(Ctl(oForm, "optForceForAll"), RadioButton).Checked = True
+                                            CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
+                                            oForm.Close()
+                                        End Sub}},
+                    Sub() Item("mnuEditToDoList").PerformClick())
+        goOTProcessCallback.ProcessCommands(False, True)
+        ' The rows of ACME and ZETA in a table (the symbol and a column's value).
+        Dim fnRows As Func(Of DAO.Database, String, String, String()) = Function(oDB, sTable, sColumn)
+                                                                            Dim colRows As New List(Of String)
+                                                                            Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT [Symbol], [" & sColumn & "] FROM [" & sTable & "] ORDER BY [Symbol]")
+                                                                            Do While Not rs.EOF
+                                                                                If {"ACME", "ZETA"}.Contains(CStr(rs.Fields("Symbol").Value)) Then colRows.Add(rs.Fields("Symbol").Value & " " & rs.Fields(sColumn).Value)
+                                                                                rs.MoveNext()
+                                                                            Loop
+                                                                            rs.Close()
+                                                                            Return colRows.ToArray()
+                                                                        End Function
+        Assert.Equal(sErrors, LoggedErrors())
+        ' ZETA's back-test in the strategy's table: ACME's trades, on the same bars...
+        Dim asTrades() As String = fnRows(goGlobals.gdbProfile, "FocusList_Example_2_1", "BTNT").Distinct().ToArray()
+        Assert.True(asTrades.Length = 2 AndAlso Val(Mid(asTrades(0), 6)) > 0 AndAlso asTrades(1) = "ZETA " & Mid(asTrades(0), 6), String.Join(", ", asTrades))
+        ' ...and one row each of ZETA and ACME in the symbols' table and the stock list.
+        Assert.Equal({"ACME 1", "ZETA 1"}, fnRows(goGlobals.gdbSymbols, "Stocks", "SymbolType"))
+        Assert.Equal({"ACME 1", "ZETA 1"}, fnRows(goGlobals.gdbSymbols, "AllStocks", "Type"))
+    End Sub
+
+    ''' <summary>
     ''' Edit Strategy: the example strategy opens in the strategy editor, a second system enabled in
     ''' its systems block is saved with it (Yes/No values as Jet keeps them), and the editor shows it
     ''' when the strategy is opened again.
