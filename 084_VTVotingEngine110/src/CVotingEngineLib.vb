@@ -360,13 +360,8 @@ Public Class CVotingEngineLib
 
             Compile()
 
-            If goSecurity.AuthorizedPRO Then
-                'Insert VBA scripts that could have changed:
-                AddVBAScript(enumVBAScriptType.enuIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
-                AddVBAScript(enumVBAScriptType.enuFilter, gcolAllFilters, gcolAllfiltersPath, Nothing, "VBAFilter.")
-                AddVBAScript(enumVBAScriptType.enuStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
-                AddVBAScript(enumVBAScriptType.enuSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
-            End If
+            'Insert VBA scripts that could have changed:
+            If goSecurity.AuthorizedPRO Then AddUserScripts()
 
             AddVBAScript(enumVBAScriptType.enuQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
             AddVBAScript(enumVBAScriptType.enuMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
@@ -377,6 +372,17 @@ Public Class CVotingEngineLib
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sHandledException, False)
         End Try
     End Function
+
+    ''' <summary>
+    ''' The user's scripts (indicators, filters, stops, systems) join the lists: under the PRO
+    ''' licence only, at the start and whenever the IDE compiles.
+    ''' </summary>
+    Public Sub AddUserScripts()
+        AddVBAScript(enumVBAScriptType.enuIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
+        AddVBAScript(enumVBAScriptType.enuFilter, gcolAllFilters, gcolAllfiltersPath, Nothing, "VBAFilter.")
+        AddVBAScript(enumVBAScriptType.enuStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
+        AddVBAScript(enumVBAScriptType.enuSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
+    End Sub
 
     ''' <summary>
     ''' Compiles the user's scripts (indicators, systems, stops, filters, measurements) before
@@ -587,13 +593,9 @@ Public Class CVotingEngineLib
     Public Sub VBAScriptChanged(ByRef anType() As enumVBAScriptType, ByRef asProgID() As String) Implements IOTVBAScriptNotify.VBAScriptChanged
         Dim sHandledException As String = String.Empty
         Try
-            'Update indicators
-            AddVBAScript(enumVBAScriptType.enuIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAIndicator.")
+            'Update the user's indicators, filters, stops and systems (under the PRO licence only)
+            If goSecurity.AuthorizedPRO Then AddUserScripts()
             AddVBAScript(enumVBAScriptType.enuQuickIndicator, gcolAllIndicators, gcolAllIndicatorsPath, gcolAllIndicatorObjects, "VBAQuickIndicator.")
-            'Update systems
-            AddVBAScript(enumVBAScriptType.enuSystem, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
-            'Update stops
-            AddVBAScript(enumVBAScriptType.enuStop, gcolAllStops, gcolAllStopsPath, gcolAllStopObjects, "VBAStop.")
             'Update measurements
             AddVBAScript(enumVBAScriptType.enuMeasurement, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
 

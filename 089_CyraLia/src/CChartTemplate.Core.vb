@@ -292,8 +292,9 @@ Partial Public Class CChartTemplate
         mbDirty = False
     End Sub
 
-    ''' <summary>Writes the template into another file and table, which then becomes its own.</summary>
+    ''' <summary>Writes the template into another file and table, which then becomes its own (a named template, no chart's custom one).</summary>
     Public Sub SaveAs(ByVal sPath As String, ByVal sTable As String)
+        mbCustom = False
         msPath = sPath
         msTable = sTable
         msName = System.IO.Path.GetFileNameWithoutExtension(sPath)

@@ -594,8 +594,9 @@ Public Class CChartTemplateMgr
 
     ''' <summary>
     ''' Saves a clone of oTemplate as sCopyToFile.vtd in the same folder as the source, or in the
-    ''' root folder when the source has no path. For example, ...\ChartTemplates\Stocks\Daily.vtd
-    ''' copied as "Weekly" gives ...\ChartTemplates\Stocks\Weekly.vtd.
+    ''' root folder when the source has no path or is a chart's own (custom) template, kept in the
+    ''' profile. For example, ...\ChartTemplates\Stocks\Daily.vtd copied as "Weekly" gives
+    ''' ...\ChartTemplates\Stocks\Weekly.vtd.
     ''' </summary>
     Public Sub Duplicate(ByVal oTemplate As CChartTemplate, ByVal sCopyToFile As String)
         Dim oNewTemplate As CChartTemplate
@@ -608,7 +609,7 @@ Public Class CChartTemplateMgr
 
             oNewTemplate = oTemplate.Clone
 
-            If oTemplate.Path.Length > 0 Then
+            If oTemplate.Path.Length > 0 AndAlso Not oTemplate.Custom Then
                 sPath = System.IO.Path.GetDirectoryName(oTemplate.Path)
             Else
                 sPath = VelnoMex.modAppUtils.AppPath & "\ChartTemplates"

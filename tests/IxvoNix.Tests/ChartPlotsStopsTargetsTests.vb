@@ -107,6 +107,44 @@ Public Class ChartPlotsStopsTargetsTests
     End Sub
 
     ''' <summary>
+    ''' Properties on Aroon's line, Periods changed, then Cancel: the settings close at once without
+    ''' asking to save (under Mono the form's Closing ran before the button's Click), and the line is
+    ''' drawn with its period as before.
+    ''' </summary>
+    <Fact>
+    Public Sub CancelInAPlotsPropertiesDiscardsTheChangeWithoutAsking()
+        Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
+        Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)
+        Dim oMenu As VelnoMex.CContextMenu = CType(ChartMouseTests.Member(Converted(), "moChartMenu"), VelnoMex.CContextMenu)
+        Dim oAsked As Timer = Nothing
+        Try
+            RightClick(oWindow, 300, 150)
+            ChartMouseTests.Items(oMenu.Menu("mnuAddIndicator").DropDownItems).First(Function(o) o.Text = "&Aroon").PerformClick()
+            Render(oWindow)
+            Dim sAroon As String = CStr(VTVotingEngine110.modSDK.gcolAllIndicators("Aroon"))
+            Dim afBefore() As Single = CType(ChartMouseTests.Member(Plots(oChart).Single(Function(p) p.ProgID = sAroon).GetGraph(1), "mafValue"), Single())
+            Dim nAsked As Integer
+            oAsked = WhenShown(Function(f) f.Text = "Save Changes?", Sub(f)
+                                                                         nAsked += 1
+                                                                         f.DialogResult = DialogResult.No
+                                                                     End Sub, True)
+            WhenShown(Function(f) TypeOf f Is CyraLia.frmPlottableSettings, Sub(f)
+                                                                                Controls(f).OfType(Of DataGridView)().First().Rows(0).Cells(1).Value = "10"
+                                                                                CType(Ctl(f, "cmdCancel"), Button).PerformClick()
+                                                                            End Sub)
+            oChart.EditPlot(Plots(oChart).Single(Function(p) p.ProgID = sAroon), True)
+
+            Assert.Equal(0, nAsked)
+            Dim oPlot As IOTSystemPlotEx = Plots(oChart).Single(Function(p) p.ProgID = sAroon)
+            Assert.Equal(25.0F, CType(oPlot.GetChild, CPlottableBase).ParameterValue(0))
+            Assert.Equal(afBefore, CType(ChartMouseTests.Member(oPlot.GetGraph(1), "mafValue"), Single()))
+        Finally
+            If Not oAsked Is Nothing Then oAsked.Dispose()
+            ChartMouseTests.CloseChart(oWindow)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Show stops ticked in Chart Options on ACME analysed with the example strategy (its Orders
     ''' block's fixed loss and eights stops on): across each trade of the strategy shown on the
     ''' chart its fixed loss stop is drawn, 2% from the entry price.

@@ -31,4 +31,27 @@ Public Class ChartTemplateTests
         oMgr.Delete("Copied")
     End Sub
 
+    ''' <summary>
+    ''' Save As from a chart's own (custom) template, kept in the profile as the start reads it: the
+    ''' copy is a template like any other, written under ChartTemplates (where the start finds it)
+    ''' and listed in the templates' tree.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveAsFromACustomTemplateWritesItUnderChartTemplates()
+        Program.Main()
+        Dim oMgr As CyraLia.CChartTemplateMgr = Manager()
+        Dim sBefore As String = LoggedErrors()
+        oMgr.Duplicate(oMgr.CreateCustomTemplate(VelnoMex.modUtilityMain.goProfile.ProfileDatabase, "ChartTemplate1"), "FromCustom")
+        Dim oCopy As CyraLia.CChartTemplate = oMgr.GetTemplate("FromCustom", False)
+        Try
+            Assert.Equal(sBefore, LoggedErrors())
+            Assert.True(File.Exists(Path.Combine(msDir, "ChartTemplates", "FromCustom.vtd")))
+            Assert.False(oCopy.Custom)
+            Dim oTree As CyraLia.CDirectoryTree = oMgr.TemplateTree
+            Assert.Contains("FromCustom", Enumerable.Range(0, oTree.NumItems).Select(Function(i) oTree.Item(i).Name))
+        Finally
+            oMgr.Delete("FromCustom")
+        End Try
+    End Sub
+
 End Class

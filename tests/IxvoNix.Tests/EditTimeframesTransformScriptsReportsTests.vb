@@ -68,7 +68,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
         Assert.Equal(sErrors, LoggedErrors())
     End Sub
 
-    ''' <summary>The IDE (behind the PRO licence: reached here as the program reaches it) compiles an indicator script.</summary>
+    ''' <summary>The IDE (behind the PRO licence: reached here as the program reaches it) compiles an indicator script, which joins the lists as the scripts do under that licence.</summary>
     <Fact>
     Public Sub CompiledScriptIndicatorIsOfferedOnTheCharts()
         Program.Main()
@@ -76,6 +76,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
         File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "Spread.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
         Dim sErrors As String = Nothing
         Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
+        CType(goIVotingEngineLib, VTVotingEngine110.CVotingEngineLib).AddUserScripts()
         Dim asIndicators() As String = Nothing
         Shown("frmChartOptions", "mnuEditChartOptions", Sub(oForm)
                                                             asIndicators = CType(Ctl(oForm, "tdbIndicators"), DataGridView).Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value))).ToArray()
@@ -85,7 +86,29 @@ Public Class EditTimeframesTransformScriptsReportsTests
     End Sub
 
     ''' <summary>
-    ''' Behind the PRO licence (the IDE's compile, as the program reaches it): a script indicator
+    ''' Without the PRO licence (refused here) Chart Options' Save As, whose copy compiles all the
+    ''' user's scripts, offers none of them: a script laid out before it is not among the charts'
+    ''' indicators.
+    ''' </summary>
+    <Fact>
+    Public Sub WithoutThePROLicenceSaveAsOffersNoUserScript()
+        Program.Main()
+        Dim sScript As String = Path.Combine(msDir, "VBA", "Indicators", "SavedRange.txt")
+        File.WriteAllText(sScript, "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
+        Dim oMgr As CyraLia.CChartTemplateMgr = CType(goChartTemplateManager, CyraLia.CChartTemplateMgr)
+        Dim asBefore() As String = VTVotingEngine110.modSDK.gcolAllIndicators.Keys.Cast(Of String)().ToArray()
+        Try
+            oMgr.Duplicate(oMgr.GetTemplate("Default", False), "Unlicensed")
+            Assert.NotNull(oMgr.GetTemplate("Unlicensed", False))
+            Assert.Equal(asBefore, VTVotingEngine110.modSDK.gcolAllIndicators.Keys.Cast(Of String)().ToArray())
+        Finally
+            oMgr.Delete("Unlicensed")
+            File.Delete(sScript)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the PRO licence (the IDE's compile, the scripts joining the lists): a script indicator
     ''' ticked in a template's Chart Options is in the template read again from its file, as the
     ''' start reads the templates once the scripts are compiled; a chart of the template draws it,
     ''' and the template saved again keeps it.
@@ -97,6 +120,7 @@ Public Class EditTimeframesTransformScriptsReportsTests
         File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "BarRange.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)
         Dim sErrors As String = Nothing
         Assert.True(VTVBA110.CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
+        CType(goIVotingEngineLib, VTVotingEngine110.CVotingEngineLib).AddUserScripts()
         Dim oMgr As CyraLia.CChartTemplateMgr = CType(goChartTemplateManager, CyraLia.CChartTemplateMgr)
         Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
         Try
