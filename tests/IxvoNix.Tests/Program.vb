@@ -114,6 +114,23 @@ Friend Module Program
         Return oParent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
     End Function
 
+    ''' <summary>
+    ''' Closes the Trade Throttle window; in the exchange's session its orders fill, and closing then
+    ''' asks whether the choke goes on managing their positions: OK.
+    ''' </summary>
+    Friend Sub CloseThrottle(ByVal oThrottle As Form)
+        Dim oAnswer As New Timer With {.Interval = 100}
+        AddHandler oAnswer.Tick, Sub()
+                                     Dim oBox As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
+                                     If oBox Is Nothing Then Exit Sub
+                                     oAnswer.Stop()
+                                     oBox.DialogResult = DialogResult.OK
+                                 End Sub
+        oAnswer.Start()
+        oThrottle.Close()
+        oAnswer.Dispose()
+    End Sub
+
     ''' <summary>The open windows of a type.</summary>
     Friend Function OpenForms(Of T As Form)() As List(Of T)
         Return Application.OpenForms.OfType(Of T)().ToList()
