@@ -82,13 +82,14 @@ Public Class PaperCancelTests
 
     <Fact>
     Public Sub AMarketOrderBeyondTheBuyingPowerHandsBackTheReason()
-        ' The market trades round the clock: the order is executed (refused) at once.
+        ' The market trades round the clock: the order is executed (refused) at once (good till cancelled: a day
+        ' order ends with the made session's 16:00 of the machine's clock).
         Dim oMarket As New CMadeMarket(Date.Today, True)
         oMarket.AddStock("ACME", 20, 21, 22)
         Dim oClient As IBrokerClient = PaperTradingTests.ConnectedPaperBroker(NewBrokerageDB(), oMarket)
         PaperTradingTests.OpenAccount(oClient, "Practice")
         Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
-            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuDay,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
             .sOrderRoute = "Default", .fQuantity = 5000000, .dLastPrice = 22, .sAccountName = "Practice"}
         Dim sToken As String = ""
         Assert.False(oClient.PlaceOrder(oDetails, sToken, Nothing))
