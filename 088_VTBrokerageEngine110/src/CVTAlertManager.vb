@@ -733,12 +733,13 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         Try
 
             ' Unknown IDs are ignored. The row is deleted and the alert dropped from memory, then
-            ' unsubscribed from data for its symbol.
+            ' taken off the data manager's notify list, which keeps its listeners by name (the ID),
+            ' so that a later alert given the same ID is told of trades.
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
             oAlert = CType(mcolAlerts.Item(CObj(nAlertID)), CVTAlert)
             DeleteAlert(oAlert)
             mcolAlerts.Remove(CObj(nAlertID))
-            moDataManager.UnNotify(oAlert.Symbol, oAlert.Country, oAlert.Exchange, oAlert.SymbolType, oAlert)
+            moDataManager.RemoveNotify(oAlert)
             RaiseEvent AlertsChanged(mcolAlerts)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)

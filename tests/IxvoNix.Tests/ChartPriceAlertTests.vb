@@ -5,8 +5,9 @@ Imports VelnoMex
 
 ''' <summary>
 ''' A price alert on the chart of a feed symbol (one the symbols database doesn't list): the
-''' chart's right-click menu > Add Alert... at the last price, the feed's trades fire it in the
-''' session, and the focus list's alerts popup edits and deletes it.
+''' chart's right-click menu > Add Alert... under the last price, the focus list's alerts popup
+''' edits and deletes it, and the next one, after the profile is opened again, fires on the
+''' feed's trades in the session.
 ''' </summary>
 Public Class ChartPriceAlertTests
 
@@ -33,36 +34,34 @@ Public Class ChartPriceAlertTests
             Assert.True(WaitFor(Function() oData.GetRTFieldDouble(enuField.enuFieldLast) > 0, 20), LoggedErrors())
             Dim sErrors As String = LoggedErrors()
 
-            ' Right click on the price: the chart's menu (its symbol looked up in every symbol table).
+            ' Right click on the price: the chart's menu (its symbol looked up in every symbol table),
+            ' Add Alert...: the last trade at or above a dollar under the last price, on the daily bars
+            ' (the made prices move a few cents a minute, either way, so the next trade fires it).
             Dim nID As Short = CShort(ChartMouseTests.Member(oWindow, "WindowID"))
-            Converted().FormMouseDown(nID, 2S, 0S, 300.0F, 150.0F)
-            Converted().FormMouseUp(nID, 2S, 0S, 300.0F, 150.0F)
-            Dim oMenu As VelnoMex.CContextMenu = CType(ChartMouseTests.Member(Converted(), "moChartMenu"), VelnoMex.CContextMenu)
-            Assert.True(WaitFor(Function() oMenu.Menu("mnuAddAlert") IsNot Nothing AndAlso oMenu.Menu("mnuAddAlert").Owner.Visible, 3))
-            Assert.Equal(sErrors, LoggedErrors())
-
-            ' Add Alert...: the last trade at or above a cent under the last price, on the daily bars.
-            Dim fLimit As Single = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast) - 0.01)
-            WhenShown(Function(f) f.GetType().Name = "frmEditAlert", Sub(f)
-                                                                            Field(f, "txtLimit").Text = fLimit.ToString("R")
-                                                                            CType(Field(f, "cmbPC"), ComboBox).SelectedIndex = CType(Field(f, "cmbPC"), ComboBox).Items.Count - 1
-                                                                            CType(f.AcceptButton, Button).PerformClick()
-                                                                        End Sub)
-            oMenu.Menu("mnuAddAlert").PerformClick()
-            Dim oAlerts As INSCollection = CType(goAlertManager, VTBrokerageEngine110.CVTAlertManager).Alerts
-            Assert.Equal(1, oAlerts.Count)
-            Dim oAlert As VTBrokerageEngine110.CVTAlert = CType(oAlerts(0), VTBrokerageEngine110.CVTAlert)
-            Assert.Equal("IBM", oAlert.Symbol)
-            Assert.Equal(IAlertManager.enuAlertType.ALERT_rtLast, oAlert.RTField)
-
-            ' The feed's trades fire it in the session; outside it a trade never fires.
-            If oData.TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(oData.GetRTFieldDate(enuField.enuFieldTradeTime)) Then
-                Assert.True(WaitFor(Function() oAlert.Fired, 10))
-                Assert.True(oAlert.FiredAt >= fLimit)
-            Else
-                WaitFor(Function() oAlert.Fired, 2)
-                Assert.False(oAlert.Fired)
-            End If
+            Dim oAlerts As INSCollection = Nothing
+            Dim fLimit As Single
+            Dim AddAlert As Func(Of VTBrokerageEngine110.CVTAlert) =
+                Function()
+                    Converted().FormMouseDown(nID, 2S, 0S, 300.0F, 150.0F)
+                    Converted().FormMouseUp(nID, 2S, 0S, 300.0F, 150.0F)
+                    Dim oMenu As VelnoMex.CContextMenu = CType(ChartMouseTests.Member(Converted(), "moChartMenu"), VelnoMex.CContextMenu)
+                    Assert.True(WaitFor(Function() oMenu.Menu("mnuAddAlert") IsNot Nothing AndAlso oMenu.Menu("mnuAddAlert").Owner.Visible, 3))
+                    Assert.Equal(sErrors, LoggedErrors())
+                    fLimit = CSng(oData.GetRTFieldDouble(enuField.enuFieldLast) - 1)
+                    WhenShown(Function(f) f.GetType().Name = "frmEditAlert", Sub(f)
+                                                                                    Field(f, "txtLimit").Text = fLimit.ToString("R")
+                                                                                    CType(Field(f, "cmbPC"), ComboBox).SelectedIndex = CType(Field(f, "cmbPC"), ComboBox).Items.Count - 1
+                                                                                    CType(f.AcceptButton, Button).PerformClick()
+                                                                                End Sub)
+                    oMenu.Menu("mnuAddAlert").PerformClick()
+                    oAlerts = CType(goAlertManager, VTBrokerageEngine110.CVTAlertManager).Alerts
+                    Assert.Equal(1, oAlerts.Count)
+                    Dim oAdded As VTBrokerageEngine110.CVTAlert = CType(oAlerts(0), VTBrokerageEngine110.CVTAlert)
+                    Assert.Equal("IBM", oAdded.Symbol)
+                    Assert.Equal(IAlertManager.enuAlertType.ALERT_rtLast, oAdded.RTField)
+                    Return oAdded
+                End Function
+            Dim oAlert As VTBrokerageEngine110.CVTAlert = AddAlert()
 
             ' The focus list's alerts popup on the symbol: Edit... (a new limit), Delete.
             Dim oGrid As DataGridView = CType(Program.Main().Controls.Find("FocusList", True)(0), DataGridView)
@@ -78,6 +77,25 @@ Public Class ChartPriceAlertTests
             Assert.Equal(fLimit + 100, oAlert.Limit)
             Item("mnuPopupAlertsDelete").PerformClick()
             Assert.Equal(0, oAlerts.Count)
+
+            ' The profile opened again (its alerts loaded again, the IDs counted from its own; its
+            ' charts closed) and a new alert on IBM's chart, with the deleted one's ID: the feed's
+            ' trades fire it in the session; outside it a trade never fires.
+            Converted().mnuFileOpenProfileClick(Path.Combine(msDir, "PROFILES", "FeedAlert.vtp"))
+            oWindow = ChartMouseTests.OpenChart("IBM")
+            nID = CShort(ChartMouseTests.Member(oWindow, "WindowID"))
+            oData = ChartMouseTests.Chart(oWindow).RTData
+            Assert.True(WaitFor(Function() oData.GetRTFieldDouble(enuField.enuFieldLast) > 0, 20), LoggedErrors())
+            Dim nDeleted As Integer = oAlert.AlertID
+            oAlert = AddAlert()
+            Assert.Equal(nDeleted, oAlert.AlertID)
+            If oData.TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(oData.GetRTFieldDate(enuField.enuFieldTradeTime)) Then
+                Assert.True(WaitFor(Function() oAlert.Fired, 10))
+                Assert.True(oAlert.FiredAt >= fLimit)
+            Else
+                WaitFor(Function() oAlert.Fired, 2)
+                Assert.False(oAlert.Fired)
+            End If
             Assert.Equal(sErrors, LoggedErrors())
         Finally
             oAnswer.Dispose()
