@@ -105,11 +105,12 @@ Partial Public Class CVTMain
         Return OpenPosition(SelectedSymbol().sSymbol)
     End Function
 
-    ''' <summary>The default broker's open position in the symbol (Nothing when it holds none).</summary>
+    ''' <summary>The default broker's open position in the symbol, in its default account (Nothing when it holds none).</summary>
     Friend Shared Function OpenPosition(ByVal sSymbol As String) As IPosition
-        If goBrokerManager Is Nothing OrElse goBrokerManager.DefaultBroker Is Nothing Then Return Nothing
+        If goBrokerManager Is Nothing OrElse goBrokerManager.DefaultBroker Is Nothing OrElse goBrokerManager.DefaultBroker.DefaultAccount Is Nothing Then Return Nothing
+        Dim sAccount As String = goBrokerManager.DefaultBroker.DefaultAccount.AccountName
         For Each oPosition As IPosition In goBrokerManager.DefaultBroker.OpenPositionCollection.SubPositions
-            If String.Compare(oPosition.Symbol, sSymbol, True) = 0 Then Return oPosition
+            If String.Compare(oPosition.Symbol, sSymbol, True) = 0 AndAlso oPosition.AccountName = sAccount Then Return oPosition
         Next
         Return Nothing
     End Function

@@ -59,7 +59,10 @@ Public Class FocusListPopupTests
         oWindow.Close()
         Assert.NotNull(oClient.OpenPositionCollection.Position("Popup", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock))
 
-        ' The focus list's Position column (columns' popup) shows it; its popup closes it.
+        ' The focus list's Position column (columns' popup) shows the default account's position; its
+        ' popup closes it.
+        Dim sDefault As String = oClient.DefaultAccount.AccountName
+        oClient.SetDefaultAccount("Popup")
         Converted().mnuPopupColumnsPositionClick()
         Try
             RightClick("ACME", "Position")
@@ -68,6 +71,7 @@ Public Class FocusListPopupTests
             Program.Main().mnuPopupPositionsClosePosition.PerformClick()
         Finally
             Converted().mnuPopupColumnsPositionClick()
+            oClient.SetDefaultAccount(sDefault)
         End Try
         Dim oData As VTProcess110.CRTData = VTProcess110.modMain.goDataServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
         Dim bInSession As Boolean = CType(oData, IOTRTData).TradePeriodPC(enuPeriodicity.enuPeriodDaily, 1).InSession(Now)
