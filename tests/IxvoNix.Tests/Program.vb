@@ -115,19 +115,19 @@ Friend Module Program
     End Function
 
     ''' <summary>
-    ''' Closes the Trade Throttle window; in the exchange's session its orders fill, and closing then
-    ''' asks whether the choke goes on managing their positions: OK.
+    ''' Closes the window, answering OK to a question its closing asks: the Trade Throttle's, in the
+    ''' exchange's session where its orders fill, whether the choke goes on managing their positions.
     ''' </summary>
-    Friend Sub CloseThrottle(ByVal oThrottle As Form)
+    Friend Sub CloseWindow(ByVal oWindow As Form)
         Dim oAnswer As New Timer With {.Interval = 100}
         AddHandler oAnswer.Tick, Sub()
-                                     Dim oBox As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
+                                     Dim oBox As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f IsNot oWindow AndAlso f.Visible AndAlso f.Modal)
                                      If oBox Is Nothing Then Exit Sub
                                      oAnswer.Stop()
                                      oBox.DialogResult = DialogResult.OK
                                  End Sub
         oAnswer.Start()
-        oThrottle.Close()
+        oWindow.Close()
         oAnswer.Dispose()
     End Sub
 
@@ -152,7 +152,7 @@ Friend Module Program
                                             oTimer.Stop()
                                             oFound = oForm
                                             If Not oSeen Is Nothing Then oSeen(oForm)
-                                            oForm.Close()
+                                            CloseWindow(oForm)
                                             Exit Sub
                                         End If
                                     Next

@@ -61,7 +61,7 @@ Public Class TradeThrottleTests
             Assert.Equal({"ACME 168"}, colOrders.Select(Function(o) o.Symbol & " " & o.Quantity).ToArray())
             Assert.Equal(sErrors, LoggedErrors())
         Finally
-            If oThrottle IsNot Nothing Then CloseThrottle(oThrottle)
+            If oThrottle IsNot Nothing Then CloseWindow(oThrottle)
             If bTable Then goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] = 'ACME'") Else goGlobals.gdbProfile.Execute("DROP TABLE " & TABLE)
             oBroker.SetDefaultAccount(sDefault)
         End Try

@@ -79,7 +79,7 @@ Public Class UserInterfaceTests
             ' (What the throttle does with the trades after its checks is the brokerage's.)
             Assert.DoesNotContain("frmTradeThrottle", ErrorLog().Substring(nLog))
         Finally
-            CloseThrottle(oThrottle)
+            CloseWindow(oThrottle)
         End Try
     End Sub
 
