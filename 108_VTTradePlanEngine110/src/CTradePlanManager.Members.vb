@@ -576,11 +576,16 @@ Partial Public Class CTradePlanManager
         oDetails.nPeriodicity = tTrade.nPeriodicity
         oDetails.nCompression = tTrade.nCompression
         oDetails.nOrderAction = nAction
-        oDetails.nOrderType = IOrder.enuOrderType.enuMarket
         oDetails.nOrderTIF = nTIF
-        oDetails.sOrderRoute = COrderUtils.DefaultRoute
         oDetails.fQuantity = tTrade.nQuantity
         oDetails.dLastPrice = tTrade.dLastPrice
+        Return PlaceMarketOrder(oDetails, sError)
+    End Function
+
+    ''' <summary>Places the order at market on the default route; sError says why it was not placed.</summary>
+    Private Function PlaceMarketOrder(ByVal oDetails As CTypePlaceOrderDetails, ByRef sError As String) As Boolean
+        oDetails.nOrderType = IOrder.enuOrderType.enuMarket
+        oDetails.sOrderRoute = COrderUtils.DefaultRoute
         ' The broker hands back the order's token, or on failure the reason in its place.
         Dim sToken As String = ""
         If moBroker.PlaceOrder(oDetails, sToken, Nothing) Then Return True
@@ -709,16 +714,10 @@ Partial Public Class CTradePlanManager
         oDetails.nPeriodicity = oPosition.Periodicity
         oDetails.nCompression = oPosition.Compression
         oDetails.nOrderAction = If(fQuantity > 0, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover)
-        oDetails.nOrderType = IOrder.enuOrderType.enuMarket
         oDetails.nOrderTIF = IOrder.enuTimeInForce.enuGTC
-        oDetails.sOrderRoute = COrderUtils.DefaultRoute
         oDetails.fQuantity = Math.Abs(fQuantity)
         oDetails.dLastPrice = oPosition.LastPrice
-        ' The broker hands back the order's token, or on failure the reason in its place.
-        Dim sToken As String = ""
-        If moBroker.PlaceOrder(oDetails, sToken, Nothing) Then Return True
-        sError = sToken
-        Return False
+        Return PlaceMarketOrder(oDetails, sError)
     End Function
 
     ''' <summary>The broker's numbers of the orders the plans have sent (those that are numbers).</summary>
