@@ -119,14 +119,7 @@ Friend Module Program
     ''' exchange's session where its orders fill, whether the choke goes on managing their positions.
     ''' </summary>
     Friend Sub CloseWindow(ByVal oWindow As Form)
-        Dim oAnswer As New Timer With {.Interval = 100}
-        AddHandler oAnswer.Tick, Sub()
-                                     Dim oBox As Form = OpenForms(Of Form)().FirstOrDefault(Function(f) f IsNot oWindow AndAlso f.Visible AndAlso f.Modal)
-                                     If oBox Is Nothing Then Exit Sub
-                                     oAnswer.Stop()
-                                     oBox.DialogResult = DialogResult.OK
-                                 End Sub
-        oAnswer.Start()
+        Dim oAnswer As Timer = WhenShown(Function(f) f IsNot oWindow AndAlso f.Modal, Sub(f) f.DialogResult = DialogResult.OK)
         oWindow.Close()
         oAnswer.Dispose()
     End Sub
