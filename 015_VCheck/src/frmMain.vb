@@ -118,9 +118,9 @@ Public Class frmMain
             SetDBEngine(goDBEngine)
             InitError(AppPath, "Logs\VCheck.log")
 
-            ' Lowercased with any trailing backslash removed, e.g. "C:\Prog\" becomes "c:\prog",
-            ' so paths can be built as gsAppPath & "\...".
-            gsAppPath = LCase(AppPath)
+            ' With any trailing backslash removed, e.g. "C:\Prog\" becomes "C:\Prog", so paths can be
+            ' built as gsAppPath & "\..." (not lowercased: a file system may tell case apart).
+            gsAppPath = AppPath
             If gsAppPath.Substring(Len(gsAppPath) - 1, 1) = "\" Then
                 gsAppPath = gsAppPath.Substring(0, Len(gsAppPath) - 1)
             End If

@@ -546,12 +546,14 @@ Partial Public Class CTradePlanManager
                 End If
             ElseIf tTrade.nQuantity > 0 Then
                 Dim sTemplate As String = If(String.IsNullOrEmpty(tTrade.sTradePlan), sTradePlan, tTrade.sTradePlan)
-                Dim bPlaced As Boolean = PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuDay, sError)
-                If bPlaced Then
-                    Dim tKept As TypeThrottleTrade = tTrade
-                    If Not bUseCustomThrottleID OrElse String.IsNullOrEmpty(tKept.sThrottleID) Then tKept.sThrottleID = sTemplate
-                    mcolThrottleTrades(sKey) = tKept
-                Else
+                Dim tKept As TypeThrottleTrade = tTrade
+                Dim tBefore As TypeThrottleTrade = Nothing
+                Dim bHeldBefore As Boolean = mcolThrottleTrades.TryGetValue(sKey, tBefore)
+                If Not bUseCustomThrottleID OrElse String.IsNullOrEmpty(tKept.sThrottleID) Then tKept.sThrottleID = sTemplate
+                ' The trade is the throttle's before it is placed, so that its position is saved with the throttle's grouping.
+                mcolThrottleTrades(sKey) = tKept
+                If Not PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuDay, sError) Then
+                    If bHeldBefore Then mcolThrottleTrades(sKey) = tBefore Else mcolThrottleTrades.Remove(sKey)
                     SyvaNo.CLogUtils.LogIt(TL("The throttle trade on '%1' could not be placed: %2", tTrade.oSymbol.sSymbol, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
                 End If
             End If
@@ -663,6 +665,7 @@ Partial Public Class CTradePlanManager
         Dim nType As enuSymbolType
         Dim oManager As IPositionManager
         Dim fHeld As Single
+        Dim fRest As Single
         If moBroker Is Nothing Then Exit Sub
         For Each oPair As KeyValuePair(Of String, String) In New List(Of KeyValuePair(Of String, String))(mcolBaskets)
             ' The key as CTradePlanUtils.CreateKey makes it: broker;account;symbol;country;exchange;type.
@@ -680,10 +683,21 @@ Partial Public Class CTradePlanManager
                     ' The position held before the basket stays: the symbol leaves the basket
                     ' before the sale of the rest, so the position keeps no basket grouping.
                     mcolBaskets.Remove(oPair.Key)
-                    If Not SellBasketPart(oManager.Positions(0), HeldQuantity(oManager) - fHeld, sError) Then mcolBaskets(oPair.Key) = oPair.Value
+                    ' Only what stands beyond the quantity held before is sold (a short: covered); at or under it nothing is.
+                    fRest = HeldQuantity(oManager) - fHeld
+                    If Math.Sign(fRest) <> Math.Sign(fHeld) Then fRest = 0
+                    If SellBasketPart(oManager.Positions(0), fRest, sError) Then SaveGrouping(oManager) Else mcolBaskets(oPair.Key) = oPair.Value
                 End If
             End If
         Next
+    End Sub
+
+    ''' <summary>The position's grouping saved as it stands now (a fill saves it too; nothing sold, nothing else would).</summary>
+    Private Sub SaveGrouping(ByVal oManager As IPositionManager)
+        If moBrokerageDB Is Nothing Then Exit Sub
+        Using oPositionData As New SyvaNo.CPositionDatabase(msBroker, moBrokerageDB)
+            oPositionData.SetAndSaveGrouping(msBroker, Me, oManager, oManager.Positions(0))
+        End Using
     End Sub
 
     Private Function OpenPosition(ByVal sAccount As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) As IPositionManager

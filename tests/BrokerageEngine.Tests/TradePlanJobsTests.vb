@@ -347,6 +347,58 @@ Public Class TradePlanJobsTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' Close Basket where the basket's part was sold by hand and more: the position, under what it
+    ''' held before the basket, stays as it is (no order) and leaves the basket, also after a restart.
+    ''' </summary>
+    <Fact>
+    Public Sub CloseBasketAfterAHandSaleUnderTheQuantityHeldBeforeTradesNothing()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("ACME", 20)
+        Dim oClient As IBrokerClient = PaperBroker(oMarket)
+        Dim nMinute As Integer
+        Dim fnTrade = Sub(nAction As IOrder.enuOrderAction, fQuantity As Single)
+                          Dim sToken As String = ""
+                          If fQuantity > 0 Then Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+                              .nCompression = 1, .nOrderAction = nAction, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+                              .sOrderRoute = "Default", .fQuantity = fQuantity, .dLastPrice = 20, .sAccountName = "Practice"}, sToken, Nothing), sToken)
+                          nMinute += 1
+                          oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(nMinute))
+                      End Sub
+        Dim fnPosition = Function() oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)
+        ' 100 held; the basket buys 50 (1,000 at 20); 120 sold by hand leave 30.
+        fnTrade(IOrder.enuOrderAction.enuBuy, 100)
+        Drive("frmBasket", Sub(f)
+                               Choose(f, "cboMethod", 2)
+                               Ctl(f, "txtAmount").Text = "1000"
+                               Click(f, "cmdTrade")
+                               Click(f, "cmdClose")
+                           End Sub)
+        oClient.TradePlanManager.DisplayBasketUI("Tech", {"ACME"}, {"US"}, {"NYSE"}, {enuSymbolType.enuSymbolTypeStock}, {"Acme"})
+        fnTrade(IOrder.enuOrderAction.enuBuy, 0)
+        Assert.Equal({"Tech", "150"}, {oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition()), CStr(fnPosition().AggregateQuantity)})
+        fnTrade(IOrder.enuOrderAction.enuSell, 120)
+
+        ' View > Brokerage > Open Positions > Basket, the basket's row > Close Basket: the view empties.
+        oClient.ShowPositionInfo()
+        Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
+        CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
+        Dim oBaskets As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
+        oBaskets.SelectedRows.Add(0)
+        CType(oBaskets.Parent.GetType().GetProperty("mnuCloseBasket", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oBaskets.Parent), ToolStripItem).PerformClick()
+        Dim nRows As Integer = oBaskets.RowCount
+        oWindow.Close()
+        Assert.Equal(0, nRows)
+        fnTrade(IOrder.enuOrderAction.enuBuy, 0)
+        Assert.Equal({"", "30"}, {oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition()), CStr(fnPosition().AggregateQuantity)})
+        ' Also when the program starts again.
+        oClient.Disconnect()
+        oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
+        Assert.Equal({"", "30"}, {oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition()), CStr(fnPosition().AggregateQuantity)})
+        oClient.Disconnect()
+        Assert.Equal("", ErrorLog())
+    End Sub
+
     <Fact>
     Public Sub ASymbolsOptionChainIsShownAndItsOptionsJoinTheFocusList()
         Dim oMarket As New CMadeMarket

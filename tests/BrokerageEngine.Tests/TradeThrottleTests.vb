@@ -55,33 +55,41 @@ Public Class TradeThrottleTests
     End Sub
 
     ''' <summary>
-    ''' The throttle's Choke button sets its choke (3 % of the price, the window's default) as the
-    ''' stop of the throttle's trade held, from the position's last price: not trailing, each click
-    ''' sets it anew.
+    ''' The throttle's trade, filled, is read back with its position when the program starts again;
+    ''' the throttle's Choke button then sets its choke (3 % of the price, the window's default) as
+    ''' the stop of the trade held, from the position's last price: not trailing, each click sets it anew.
     ''' </summary>
     <Fact>
-    Public Sub TheChokeButtonSetsTheStopOfTheThrottlesTrades()
+    Public Sub TheChokeButtonSetsTheStopOfTheThrottlesTradesAfterARestart()
         Dim oMarket As New CMadeMarket
         oMarket.AddStock("ACME", 20)
-        Dim oPlans As ITradePlanManager = TradePlanJobsTests.PaperBroker(oMarket).TradePlanManager
-        goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", goBrokerManager.DefaultBroker, "TradePlanManager", oPlans)
+        Dim oClient As IBrokerClient = TradePlanJobsTests.PaperBroker(oMarket)
+        Dim tTrade As New TypeThrottleTrade With {.sAccount = "Practice", .bLong = True, .nQuantity = 100, .dLastPrice = 20, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1}
+        tTrade.oSymbol.sSymbol = "ACME" : tTrade.oSymbol.sCountry = "US" : tTrade.oSymbol.sExchange = "NYSE" : tTrade.oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock
+        ' In the session, a trade at the market: filled as it is placed.
+        oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(1))
+        oClient.TradePlanManager.SubmitPrivoTraTrades(New SortedList(Of String, TypeThrottleTrade) From {{"ACME", tTrade}}, False, "(None)", False)
+        Assert.Equal(100.0F, oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0).AggregateQuantity)
+        oClient.Disconnect()
+        oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
+        Dim oPlans As ITradePlanManager = oClient.TradePlanManager
+        Assert.Equal("(None)", oPlans.GetThrottleID(oClient.Broker, oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)))
+        goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", oClient, "TradePlanManager", oPlans)
         LayOutThrottle()
         oPlans.ShowTradeThrottle(Today, True, False)
         Try
-            Dim tTrade As New TypeThrottleTrade With {.sAccount = "Practice", .bLong = True, .nQuantity = 100, .dLastPrice = 20, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1}
-            tTrade.oSymbol.sSymbol = "ACME" : tTrade.oSymbol.sCountry = "US" : tTrade.oSymbol.sExchange = "NYSE" : tTrade.oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock
-            oPlans.SubmitPrivoTraTrades(New SortedList(Of String, TypeThrottleTrade) From {{"ACME", tTrade}}, False, "(None)", False)
-            oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(1))
+            oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(2))
             Dim oChoke As Button = CType(ThrottleWindows().Single().Controls.Find("cmdChoke", True).Single(), Button)
 
             oChoke.PerformClick()
             Assert.Equal(19.4, oPlans.ThrottleTrades.Values.Single().dChokeStop, 6)
-            oMarket.DataManager.Tick("ACME", 22, oMarket.Opening.AddMinutes(2))
+            oMarket.DataManager.Tick("ACME", 22, oMarket.Opening.AddMinutes(3))
             oChoke.PerformClick()
             Assert.Equal(21.34, oPlans.ThrottleTrades.Values.Single().dChokeStop, 6)
             Assert.Equal("", ErrorLog())
         Finally
             oPlans.CloseTradeThrottle(False)
+            oClient.Disconnect()
         End Try
     End Sub
 

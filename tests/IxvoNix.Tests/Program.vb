@@ -12,7 +12,7 @@ Imports VelnoMex
 ''' where the program's exe and libraries are built, laid out as the build lays out out/: Dlls\ is
 ''' this folder (with the libraries of out/Dlls this test does not reference), Plugins\ and the
 ''' other read-only folders are out's, and the folders the program writes (the databases, the
-''' profiles with the example profile, the made data) are fresh copies of out's.
+''' profiles, the made data) are fresh copies of out's, with the example profile as the build makes it.
 ''' </summary>
 Friend Module Program
     Friend ReadOnly msDir As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
@@ -50,6 +50,7 @@ Friend Module Program
             If Directory.Exists(Path.Combine(msDir, sFolder)) Then Directory.Delete(Path.Combine(msDir, sFolder), True)
             If Directory.Exists(Path.Combine(msOut, sFolder)) Then CopyFolder(Path.Combine(msOut, sFolder), Path.Combine(msDir, sFolder))
         Next
+        File.Copy(Path.Combine(msDir, "ExampleProfile.vtp"), Path.Combine(msDir, "PROFILES", "Default.vtp"), True)
         Directory.CreateDirectory(Path.Combine(msDir, "VBA", "Indicators"))
         ' A user's indicator script, there before the start.
         File.WriteAllText(Path.Combine(msDir, "VBA", "Indicators", "StartRange.txt"), "#Indicator" & vbCrLf & "Return High - Low" & vbCrLf)

@@ -26,7 +26,7 @@ Public Class StrategiesToDoListTests
         Next
         File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Dim sProfile As String = "Example" & Now.Ticks
-        File.Copy(Path.Combine(sOut, "PROFILES", "Default.vtp"), Path.Combine(msDir, "PROFILES", sProfile & ".vtp"))
+        File.Copy(Path.Combine(msDir, "ExampleProfile.vtp"), Path.Combine(msDir, "PROFILES", sProfile & ".vtp"))
         Converted().mnuFileOpenProfileClick(sProfile)
     End Sub
 
