@@ -220,7 +220,6 @@ Friend Class ctlOpenPositions
             sGrouping = mdvGrouping.Item(nIndex)(GROUPINGS_TABLE)
 
             moTradePlanManager.CloseBasket(False, sGrouping, msAccountName)
-            UpdateOpenPositions()
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
@@ -233,7 +232,6 @@ Friend Class ctlOpenPositions
 
         Try
             moTradePlanManager.CloseBasket(True, "All Baskets", msAccountName)
-            UpdateOpenPositions()
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
@@ -1414,15 +1412,6 @@ Friend Class ctlOpenPositions
             If bRegroup Then UpdateGrouping() Else UpdateGroupedFields()
         End If
 
-    End Sub
-
-    ''' <summary>Each open position's row follows its basket again: one that left its basket with nothing sold raised no position event.</summary>
-    Private Sub UpdateOpenPositions()
-        For Each oManager As IPositionManager In moBroker.OpenPositionCollection.Positions
-            For Each oPosition As IPosition In oManager.Positions
-                UpdateOpenPosition(oPosition)
-            Next
-        Next
     End Sub
 
     ''' <summary>

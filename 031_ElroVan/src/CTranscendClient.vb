@@ -304,7 +304,7 @@ Public Class CTranscendClient
             ' it during login. The session then opens on the gateway stored by MessageLogon or the
             ' debug setting. The wait that follows succeeds only when mbLoggedIn is set and at
             ' least one account has loaded.
-            moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, False)
+            moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, False) With {.NotifyManager = moNotifyManager}
 
             'If we return GatewayResponse_Received then this is the gateway to connect to.
             moFixServer = New CFixServer("NIRVMULTI", sServerDir, sServerDir, "", True, msGatewayResponse_IPAddress, mnGatewayResponse_Port, mbFIXIB, msUserID, msPassword, False)

@@ -171,7 +171,7 @@ Partial Public Class CPaperClient
         ' below, so this must come first.
         moOTUtility.MainWindowDetails(muiWindowInfo)
 
-        moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
+        moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True) With {.NotifyManager = moNotifyManager}
 
         moTradePlanManager.SetGroupings(Me.Broker, mcolOpenPositions)
 

@@ -2403,7 +2403,7 @@ Partial Public Class CMBClient
         ElseIf mbOrdersLoggedIn And mbQuotesLoggedIn Then
             ' The trade plan manager is created before the platform is told the broker is
             ' connected and before BrokerConnected is sent.
-            moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, Me.moDataManager, Me.moAnalyzeManager, Me.moOTUtility, Me.moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
+            moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, Me.moDataManager, Me.moAnalyzeManager, Me.moOTUtility, Me.moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True) With {.NotifyManager = moNotifyManager}
             moOTUtility.RelayBrokerConnection(True)
             moNotifyManager.NotifyBrokerEvent(Me.Broker, Me.Name, SyvaNo.CNotificationManager.enuBrokerEvent.enuConnect, True, False)
             Return True

@@ -147,7 +147,7 @@ Public Class CDalveDexClient
             If oOrders IsNot Nothing Then ApplyOrders(oOrders)
         Next
 
-        moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True)
+        moTradePlanManager = New VTTradePlanEngine110.CTradePlanManager(Me, moDataManager, moAnalyzeManager, moOTUtility, moSWLiveTradeServer, moThreadSynch, moBrokerageDB, True) With {.NotifyManager = moNotifyManager}
         Dim oWinInfo As ZenveLor.IWindowInfo = Nothing
         moOTUtility.MainWindowDetails(oWinInfo)
         moNSManager = New VTBrokerageUI110.frmBrokerManager

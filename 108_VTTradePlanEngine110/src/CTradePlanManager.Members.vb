@@ -11,6 +11,7 @@ Partial Public Class CTradePlanManager
     Private Const INI_SECTION As String = "TradePlans"
     Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultPlan"
     Private Const INI_SECTION_BASKET_HELD As String = "BasketHeld"
+    Private Const INI_SECTION_BASKET_LONG As String = "BasketLong"
     Private Const DEFAULT_TEMPLATE As String = "Default"
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
@@ -22,7 +23,12 @@ Partial Public Class CTradePlanManager
     Private ReadOnly mcolBaskets As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>The quantity each basket's symbol held before the basket traded it, by the same key.</summary>
     Private ReadOnly mcolBasketHeld As New Dictionary(Of String, Single)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The side each basket's symbol was traded on (True: a Buy basket), by the same key.</summary>
+    Private ReadOnly mcolBasketLong As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
     Private mbPrivoTraAborted As Boolean
+
+    ''' <summary>The broker's notification manager (its client hands it in), which tells the position events of a closed basket.</summary>
+    Public Property NotifyManager As SyvaNo.CNotificationManager
 
 #Region "Templates"
     ''' <summary>The templates' folder: one Jet file per template (Name.ott) with its TemplateData.</summary>
@@ -492,11 +498,26 @@ Partial Public Class CTradePlanManager
                 mcolBaskets(sKey) = sGrouping.Substring(GROUP_BASKET.Length)
                 Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
                 mcolBasketHeld(sKey) = oIni.LoadData(INI_SECTION_BASKET_HELD, sKey, 0.0F)
+                mcolBasketLong(sKey) = oIni.LoadData(INI_SECTION_BASKET_LONG, sKey, True)
                 oIni.Dispose()
             ElseIf sGrouping.StartsWith(GROUP_THROTTLE, StringComparison.OrdinalIgnoreCase) Then
                 tTrade = New TypeThrottleTrade
                 tTrade.sBroker = sBroker
                 tTrade.sAccount = oManager.AccountName
+                ' The symbol's group and name as the focus list holds them, its side, quantity and last price as its position.
+                Dim atSymbols() As tSymbol = Nothing
+                If goWorld IsNot Nothing Then goWorld.GetAllSymbols(atSymbols)
+                tTrade.oSymbol = If(atSymbols, New tSymbol() {}).FirstOrDefault(Function(t) String.Compare(t.sSymbol, oManager.Symbol, True) = 0)
+                If oManager.NumPositions > 0 Then
+                    With oManager.Positions(0)
+                        tTrade.bLong = .AggregateQuantity > 0
+                        tTrade.nQuantity = CInt(Math.Abs(.AggregateQuantity))
+                        tTrade.dLastPrice = .LastPrice
+                        tTrade.dFundsNeeded = tTrade.nQuantity * .LastPrice
+                        tTrade.nPeriodicity = .Periodicity
+                        tTrade.nCompression = .Compression
+                    End With
+                End If
                 tTrade.oSymbol.sSymbol = oManager.Symbol
                 tTrade.oSymbol.sDisplaySymbol = oManager.Symbol
                 tTrade.oSymbol.sCountry = oManager.Country
@@ -607,7 +628,7 @@ Partial Public Class CTradePlanManager
         If moBroker Is Nothing Then Return 0
         For Each tTrade As TypeThrottleTrade In colTrades
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
-            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)))
+            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)), tTrade.bLong)
             mcolBaskets(sKey) = sBasket
             If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
                 nPlaced += 1
@@ -666,6 +687,7 @@ Partial Public Class CTradePlanManager
         Dim oManager As IPositionManager
         Dim fHeld As Single
         Dim fRest As Single
+        Dim bLong As Boolean
         If moBroker Is Nothing Then Exit Sub
         For Each oPair As KeyValuePair(Of String, String) In New List(Of KeyValuePair(Of String, String))(mcolBaskets)
             ' The key as CTradePlanUtils.CreateKey makes it: broker;account;symbol;country;exchange;type.
@@ -683,21 +705,28 @@ Partial Public Class CTradePlanManager
                     ' The position held before the basket stays: the symbol leaves the basket
                     ' before the sale of the rest, so the position keeps no basket grouping.
                     mcolBaskets.Remove(oPair.Key)
-                    ' Only what stands beyond the quantity held before is sold (a short: covered); at or under it nothing is.
+                    ' On the basket's side: a Buy basket sells only what stands above the quantity held
+                    ' before, a Sell Short basket covers only what stands below it; else nothing is.
                     fRest = HeldQuantity(oManager) - fHeld
-                    If Math.Sign(fRest) <> Math.Sign(fHeld) Then fRest = 0
+                    bLong = True
+                    mcolBasketLong.TryGetValue(oPair.Key, bLong)
+                    If (fRest > 0) <> bLong Then fRest = 0
                     If SellBasketPart(oManager.Positions(0), fRest, sError) Then SaveGrouping(oManager) Else mcolBaskets(oPair.Key) = oPair.Value
                 End If
             End If
         Next
     End Sub
 
-    ''' <summary>The position's grouping saved as it stands now (a fill saves it too; nothing sold, nothing else would).</summary>
+    ''' <summary>
+    ''' The position's grouping saved as it stands now, and the position's update told to the
+    ''' broker's position events (a fill does both too; nothing sold, nothing else would).
+    ''' </summary>
     Private Sub SaveGrouping(ByVal oManager As IPositionManager)
         If moBrokerageDB Is Nothing Then Exit Sub
         Using oPositionData As New SyvaNo.CPositionDatabase(msBroker, moBrokerageDB)
             oPositionData.SetAndSaveGrouping(msBroker, Me, oManager, oManager.Positions(0))
         End Using
+        If NotifyManager IsNot Nothing Then NotifyManager.NotifyPositionEvent(msBroker, SyvaNo.CNotificationManager.enuPositionEvent.enuPositionUpdated, oManager.Positions(0))
     End Sub
 
     Private Function OpenPosition(ByVal sAccount As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nType As enuSymbolType) As IPositionManager
@@ -705,11 +734,13 @@ Partial Public Class CTradePlanManager
         Return moBroker.OpenPositionCollection.Position(sAccount, sSymbol, sCountry, sExchange, nType)
     End Function
 
-    ''' <summary>The quantity held before the basket, also in the brokerage settings, where SetGroupings finds it after a restart.</summary>
-    Private Sub SetBasketHeld(ByVal sKey As String, ByVal fHeld As Single)
+    ''' <summary>The quantity held before the basket and the basket's side, also in the brokerage settings, where SetGroupings finds them after a restart.</summary>
+    Private Sub SetBasketHeld(ByVal sKey As String, ByVal fHeld As Single, ByVal bLong As Boolean)
         mcolBasketHeld(sKey) = fHeld
+        mcolBasketLong(sKey) = bLong
         Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
         oIni.SaveData(INI_SECTION_BASKET_HELD, sKey, fHeld)
+        oIni.SaveData(INI_SECTION_BASKET_LONG, sKey, bLong)
         oIni.Dispose()
     End Sub
 

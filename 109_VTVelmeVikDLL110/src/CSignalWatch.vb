@@ -702,21 +702,28 @@ Public Class CSignalWatch
     Public Sub GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As ZenveLor.enuSignals, ByRef anPatternsLong() As ZenveLor.enuPatternDirection, ByRef asStrategiesLong() As String, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As ZenveLor.enuSignals, ByRef anPatternsShort() As ZenveLor.enuPatternDirection, ByRef asStrategiesShort() As String, ByRef bUseSecondList As Boolean) Implements IOTSignalWatch.GetCurrentSignalsAndPatterns
         ' The focus list's symbols with a long or short signal of the best strategy in the main
         ' timeframe (the strategy's focus list table; with no best strategy, the one the analysis
-        ' writes for all strategies).
+        ' writes for all strategies), each with the signal of its code there.
         Dim colLong As New List(Of tSymbol), colShort As New List(Of tSymbol)
+        Dim colLongSignals As New List(Of enuSignals), colShortSignals As New List(Of enuSignals)
         Dim sStrategy As String = If(Len(goVote.BestStrategy) > 0, goVote.BestStrategy, "All Strategies")
         Dim colSignals As Dictionary(Of String, Integer) = CType(goWorld, CWorld).StrategySignals(sStrategy, goGlobals.MainPeriodicity, goGlobals.MainCompression)
         Dim atAll() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atAll) - 1
             Dim nSignal As Integer
             If Not colSignals.TryGetValue(atAll(nIndex).sSymbol, nSignal) Then Continue For
-            If nSignal > 0 Then colLong.Add(atAll(nIndex)) Else If nSignal < 0 Then colShort.Add(atAll(nIndex))
+            Dim nEnum As enuSignals = CWorld.SignalOfCode(nSignal)
+            If (nEnum And CWorld.LONG_SIGNALS) <> 0 Then
+                colLong.Add(atAll(nIndex)) : colLongSignals.Add(nEnum)
+            ElseIf (nEnum And CWorld.SHORT_SIGNALS) <> 0 Then
+                colShort.Add(atAll(nIndex)) : colShortSignals.Add(nEnum)
+            End If
         Next
         atSymbolsLong = colLong.ToArray() : atSymbolsShort = colShort.ToArray()
-        ReDim anSignalsLong(colLong.Count - 1) : ReDim anPatternsLong(colLong.Count - 1) : ReDim asStrategiesLong(colLong.Count - 1)
-        ReDim anSignalsShort(colShort.Count - 1) : ReDim anPatternsShort(colShort.Count - 1) : ReDim asStrategiesShort(colShort.Count - 1)
-        For nIndex As Integer = 0 To colLong.Count - 1 : anSignalsLong(nIndex) = enuSignals.enuSignalsLong : asStrategiesLong(nIndex) = sStrategy : Next
-        For nIndex As Integer = 0 To colShort.Count - 1 : anSignalsShort(nIndex) = enuSignals.enuSignalsShort : asStrategiesShort(nIndex) = sStrategy : Next
+        anSignalsLong = colLongSignals.ToArray() : anSignalsShort = colShortSignals.ToArray()
+        ReDim anPatternsLong(colLong.Count - 1) : ReDim asStrategiesLong(colLong.Count - 1)
+        ReDim anPatternsShort(colShort.Count - 1) : ReDim asStrategiesShort(colShort.Count - 1)
+        For nIndex As Integer = 0 To colLong.Count - 1 : asStrategiesLong(nIndex) = sStrategy : Next
+        For nIndex As Integer = 0 To colShort.Count - 1 : asStrategiesShort(nIndex) = sStrategy : Next
         bUseSecondList = False
     End Sub
 

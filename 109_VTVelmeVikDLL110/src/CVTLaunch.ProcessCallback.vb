@@ -162,7 +162,9 @@ Partial Public Class CVTLaunch
         Dim atSymbols() As tSymbol = Nothing
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
             Dim nSignal As Integer
-            If String.Compare(atSymbols(nIndex).sGroup, sSymbol, True) = 0 AndAlso colSignals.TryGetValue(atSymbols(nIndex).sSymbol, nSignal) Then stats.sig += Math.Sign(nSignal)
+            If String.Compare(atSymbols(nIndex).sGroup, sSymbol, True) <> 0 OrElse Not colSignals.TryGetValue(atSymbols(nIndex).sSymbol, nSignal) Then Continue For
+            If (CWorld.SignalOfCode(nSignal) And CWorld.LONG_SIGNALS) <> 0 Then stats.sig += 1
+            If (CWorld.SignalOfCode(nSignal) And CWorld.SHORT_SIGNALS) <> 0 Then stats.sig -= 1
         Next
     End Sub
 

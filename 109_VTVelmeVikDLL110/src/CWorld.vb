@@ -112,6 +112,28 @@ Public Class CWorld
         Return colSignals
     End Function
 
+    Friend Const LONG_SIGNALS As enuSignals = enuSignals.enuSignalsPendingLong Or enuSignals.enuSignalsLong Or enuSignals.enuSignalsReinforcingLong Or enuSignals.enuSignalsTradingLong
+    Friend Const SHORT_SIGNALS As enuSignals = enuSignals.enuSignalsPendingShort Or enuSignals.enuSignalsShort Or enuSignals.enuSignalsReinforcingShort Or enuSignals.enuSignalsTradingShort
+
+    ''' <summary>
+    ''' The signal of a masked signal code (103 modSignals' ID_ codes, as StrategySignals gives
+    ''' them): Pending (Enter), New, Reinforcing (X) or Trading (In), long or short; none for Exit,
+    ''' No Signal, a dash or no code.
+    ''' </summary>
+    Friend Shared Function SignalOfCode(ByVal nCode As Integer) As enuSignals
+        Select Case nCode
+            Case ID_ENTER_LONG : Return enuSignals.enuSignalsPendingLong
+            Case ID_ENTER_SHORT : Return enuSignals.enuSignalsPendingShort
+            Case ID_LONG : Return enuSignals.enuSignalsLong
+            Case ID_SHORT : Return enuSignals.enuSignalsShort
+            Case ID_XLONG : Return enuSignals.enuSignalsReinforcingLong
+            Case ID_XSHORT : Return enuSignals.enuSignalsReinforcingShort
+            Case ID_IN_LONG : Return enuSignals.enuSignalsTradingLong
+            Case ID_IN_SHORT : Return enuSignals.enuSignalsTradingShort
+        End Select
+        Return enuSignals.enuSignalsNone
+    End Function
+
     ''' <summary>A symbol charted from outside the profile joins it (in the group of its type).</summary>
     Friend Sub AddToProfile(ByVal tSymbol As tSymbol)
         With tSymbol

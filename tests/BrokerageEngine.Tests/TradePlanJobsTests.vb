@@ -379,13 +379,14 @@ Public Class TradePlanJobsTests
         Assert.Equal({"Tech", "150"}, {oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition()), CStr(fnPosition().AggregateQuantity)})
         fnTrade(IOrder.enuOrderAction.enuSell, 120)
 
-        ' View > Brokerage > Open Positions > Basket, the basket's row > Close Basket: the view empties.
+        ' View > Brokerage > Open Positions > Basket open; Close Basket from the focus list's popup
+        ' (the group's basket in the default account): the view empties.
         oClient.ShowPositionInfo()
         Dim oWindow As Form = TradePlanWindowsTests.OpenWindow("frmBrokerManager")
         CType(Ctl(oWindow, "optDisplayBasket"), RadioButton).Checked = True
         Dim oBaskets As C1.Win.C1TrueDBGrid.C1TrueDBGrid = CType(Ctl(oWindow, "tdbOPGrouping"), C1.Win.C1TrueDBGrid.C1TrueDBGrid)
-        oBaskets.SelectedRows.Add(0)
-        CType(oBaskets.Parent.GetType().GetProperty("mnuCloseBasket", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oBaskets.Parent), ToolStripItem).PerformClick()
+        Assert.Equal(1, oBaskets.RowCount)
+        oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")
         Dim nRows As Integer = oBaskets.RowCount
         oWindow.Close()
         Assert.Equal(0, nRows)
@@ -395,6 +396,46 @@ Public Class TradePlanJobsTests
         oClient.Disconnect()
         oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
         Assert.Equal({"", "30"}, {oClient.TradePlanManager.GetBasketID(oClient.Broker, fnPosition()), CStr(fnPosition().AggregateQuantity)})
+        oClient.Disconnect()
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+    ''' <summary>
+    ''' A Sell Short basket over a long position (100 held, 150 sold short: 50 short), the program
+    ''' started again between: Close Basket covers what the basket sold, the 100 held before back.
+    ''' </summary>
+    <Fact>
+    Public Sub CloseBasketCoversASellShortBasketTradedAgainstALongPosition()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("ACME", 20)
+        Dim oClient As IBrokerClient = PaperBroker(oMarket)
+        Dim nMinute As Integer
+        Dim fnTick = Sub()
+                         nMinute += 1
+                         oMarket.DataManager.Tick("ACME", 20, oMarket.Opening.AddMinutes(nMinute))
+                     End Sub
+        Dim fnHeld = Function() {oClient.TradePlanManager.GetBasketID(oClient.Broker, oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)),
+                                 CStr(oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0).AggregateQuantity)}
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 20, .sAccountName = "Practice"}, sToken, Nothing), sToken)
+        fnTick()
+        Drive("frmBasket", Sub(f)
+                               Choose(f, "cboSide", 1)
+                               Choose(f, "cboMethod", 2)
+                               Ctl(f, "txtAmount").Text = "3000"
+                               Click(f, "cmdTrade")
+                               Click(f, "cmdClose")
+                           End Sub)
+        oClient.TradePlanManager.DisplayBasketUI("Tech", {"ACME"}, {"US"}, {"NYSE"}, {enuSymbolType.enuSymbolTypeStock}, {"Acme"})
+        fnTick()
+        Assert.Equal({"Tech", "-50"}, fnHeld())
+        oClient.Disconnect()
+        oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
+        oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")
+        fnTick()
+        Assert.Equal({"", "100"}, fnHeld())
         oClient.Disconnect()
         Assert.Equal("", ErrorLog())
     End Sub

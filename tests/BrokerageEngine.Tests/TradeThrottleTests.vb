@@ -55,8 +55,8 @@ Public Class TradeThrottleTests
     End Sub
 
     ''' <summary>
-    ''' The throttle's trade, filled, is read back with its position when the program starts again;
-    ''' the throttle's Choke button then sets its choke (3 % of the price, the window's default) as
+    ''' The throttle's trade, filled, is read back with its position when the program starts again
+    ''' (its side, quantity and last price too); the throttle's Choke button then sets its choke (3 % of the price, the window's default) as
     ''' the stop of the trade held, from the position's last price: not trailing, each click sets it anew.
     ''' </summary>
     <Fact>
@@ -74,6 +74,9 @@ Public Class TradeThrottleTests
         oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
         Dim oPlans As ITradePlanManager = oClient.TradePlanManager
         Assert.Equal("(None)", oPlans.GetThrottleID(oClient.Broker, oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)))
+        ' As EXIT Trades shows it: the trade's side, quantity, last price and value from its position.
+        Dim tBack As TypeThrottleTrade = oPlans.ThrottleTrades.Values.Single()
+        Assert.Equal({"True", "100", "20", "2000"}, {CStr(tBack.bLong), CStr(tBack.nQuantity), CStr(tBack.dLastPrice), CStr(tBack.dFundsNeeded)})
         goBrokerManager = MadeObject(Of IBrokerManager).Make("DefaultBroker", oClient, "TradePlanManager", oPlans)
         LayOutThrottle()
         oPlans.ShowTradeThrottle(Today, True, False)

@@ -10,9 +10,8 @@ Public Class ChartIndicatorTests
     <Fact>
     Public Sub AnIndicatorIsPlottedOnTheChartOfAnAnalysedSymbol()
         Program.Main()
-        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
-        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        File.Copy(Path.Combine(msDir, "ExampleStrategy.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Converted().mnuFileOpenProfileClick("Default")
         Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
         Dim oCallback As IOTProcessCallback = goOTProcessCallback

@@ -153,7 +153,7 @@ Public Class ChartPlotsStopsTargetsTests
     Public Sub ShowStopsDrawsTheStopsOfTheStrategysTrades()
         Program.Main()
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
-        File.Copy(Path.Combine(msDir, "..", "..", "..", "..", "out", "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        File.Copy(Path.Combine(msDir, "ExampleStrategy.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Converted().mnuFileOpenProfileClick("Default")
         Dim oWindow As Object = ChartMouseTests.OpenChart("ACME")
         Dim oChart As CyraLia.CChart = ChartMouseTests.Chart(oWindow)

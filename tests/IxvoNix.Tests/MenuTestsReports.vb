@@ -32,10 +32,9 @@ Public Class MenuTestsReports
     <Fact>
     Public Sub PrintReportsOpensOnTheExampleStrategyAndShowsItsSummary()
         Dim oMain As IxvoNix.mdiMain = Program.Main()
-        ' The strategies folder as the build lays it out; the example profile (re)opened loads its strategy.
-        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
+        ' The example strategy as the build makes it; the example profile (re)opened loads it.
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
-        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        File.Copy(Path.Combine(msDir, "ExampleStrategy.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Converted().mnuFileOpenProfileClick("Default")
         ' ACME's daily chart opened as the start opens it (its bars loaded), then ACME analysed with its
         ' strategies and back-test, as the analysis server asks the launcher.

@@ -19,12 +19,11 @@ Public Class StrategiesToDoListTests
         Program.Main()
         ' As a user starts the program (not the self-tests' automatic run, which other tests start).
         goGlobals.AutoTesting = False
-        Dim sOut As String = Path.GetFullPath(Path.Combine(msDir, "..", "..", "..", "..", "out"))
         Directory.CreateDirectory(Path.Combine(msDir, "Strategies"))
         For Each sFile As String In Directory.GetFiles(Path.Combine(msDir, "Strategies"), "*.ots")
             File.Delete(sFile)
         Next
-        File.Copy(Path.Combine(sOut, "Strategies", "Example.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
+        File.Copy(Path.Combine(msDir, "ExampleStrategy.ots"), Path.Combine(msDir, "Strategies", "Example.ots"), True)
         Dim sProfile As String = "Example" & Now.Ticks
         File.Copy(Path.Combine(msDir, "ExampleProfile.vtp"), Path.Combine(msDir, "PROFILES", sProfile & ".vtp"))
         Converted().mnuFileOpenProfileClick(sProfile)

@@ -30,7 +30,7 @@ Public Class TradeThrottleTests
         Dim bTable As Boolean = goGlobals.gdbProfile.TableDefs.Cast(Of DAO.TableDef)().Any(Function(o) String.Compare(o.Name, "FocusList_All Strategies_2_1", True) = 0)
         If Not bTable Then goGlobals.gdbProfile.Execute("CREATE TABLE " & TABLE & " ([Symbol] TEXT(50), [Sig] LONG)")
         goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] = 'ACME'")
-        goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', 1)")
+        goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', " & ID_LONG & ")")
         Dim oThrottle As frmThrottleBase = Nothing
         Try
             Converted().mnuViewTradeThrottleClick()
@@ -64,6 +64,38 @@ Public Class TradeThrottleTests
             If oThrottle IsNot Nothing Then CloseWindow(oThrottle)
             If bTable Then goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] = 'ACME'") Else goGlobals.gdbProfile.Execute("DROP TABLE " & TABLE)
             oBroker.SetDefaultAccount(sDefault)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The analysis' masked codes in the strategy's table (103 modSignals' ID_ codes) are read as
+    ''' their signals by the throttle's signal watch and by the group statistics: a short as a short,
+    ''' an Enter Long as a Pending Long, Exit and No Signal on neither side.
+    ''' </summary>
+    <Fact>
+    Public Sub TheAnalysisSignalCodesAreReadAsTheirSignals()
+        Program.Main()
+        Converted().mnuFileOpenProfileClick("Default")
+        Const TABLE As String = "[FocusList_All Strategies_2_1]"
+        Dim bTable As Boolean = goGlobals.gdbProfile.TableDefs.Cast(Of DAO.TableDef)().Any(Function(o) String.Compare(o.Name, "FocusList_All Strategies_2_1", True) = 0)
+        If Not bTable Then goGlobals.gdbProfile.Execute("CREATE TABLE " & TABLE & " ([Symbol] TEXT(50), [Sig] LONG)")
+        Dim fnSignals = Function(nAcme As Integer, nBolt As Integer) As String()
+                            goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] IN ('ACME', 'BOLT')")
+                            goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', " & nAcme & ")")
+                            goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('BOLT', " & nBolt & ")")
+                            Dim atLong() As tSymbol = Nothing, atShort() As tSymbol = Nothing, anLong() As enuSignals = Nothing, anShort() As enuSignals = Nothing
+                            goBrokerManager.OTUtility.GetCurrentSignalsAndPatterns(atLong, anLong, Nothing, Nothing, atShort, anShort, Nothing, Nothing, False)
+                            Dim tStats As New TSTATS
+                            goOTProcessCallback.CalculateGroupStatisticsPC("Made", "", "", enuSymbolType.enuSymbolTypeStock, enuSymbolClass.enuGroup, "", enuPeriodicity.enuPeriodDaily, 1, "All Strategies", False, Nothing, tStats)
+                            Return atLong.Select(Function(t, n) "L " & t.sSymbol & " " & anLong(n).ToString()).Concat(atShort.Select(Function(t, n) "S " & t.sSymbol & " " & anShort(n).ToString())) _
+                                .Where(Function(x) x.Contains(" ACME ") OrElse x.Contains(" BOLT ")).Concat({"Made " & tStats.sig}).ToArray()
+                        End Function
+        Try
+            Assert.Equal({"L BOLT enuSignalsPendingLong", "S ACME enuSignalsShort", "Made 0"}, fnSignals(ID_SHORT, ID_ENTER_LONG))
+            Assert.Equal({"L ACME enuSignalsTradingLong", "Made 1"}, fnSignals(ID_IN_LONG, ID_EXIT))
+            Assert.Equal({"Made 0"}, fnSignals(ID_NOSIG, ID_DASH))
+        Finally
+            If bTable Then goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] IN ('ACME', 'BOLT')") Else goGlobals.gdbProfile.Execute("DROP TABLE " & TABLE)
         End Try
     End Sub
 
