@@ -490,6 +490,7 @@ Partial Public Class CTradePlanManager
         Dim sGrouping As String
         Dim sKey As String
         Dim tTrade As TypeThrottleTrade
+        Dim atSymbols() As tSymbol = Nothing
         If colPositions Is Nothing Then Exit Sub
         For Each oManager As IPositionManager In colPositions.Positions
             sGrouping = If(oManager.Grouping, "")
@@ -504,9 +505,8 @@ Partial Public Class CTradePlanManager
                 tTrade = New TypeThrottleTrade
                 tTrade.sBroker = sBroker
                 tTrade.sAccount = oManager.AccountName
-                ' The symbol's group and name as the focus list holds them, its side, quantity and last price as its position.
-                Dim atSymbols() As tSymbol = Nothing
-                If goWorld IsNot Nothing Then goWorld.GetAllSymbols(atSymbols)
+                ' The symbol's group and name as the focus list holds them (read once), its side, quantity and last price as its position.
+                If atSymbols Is Nothing AndAlso goWorld IsNot Nothing Then goWorld.GetAllSymbols(atSymbols)
                 tTrade.oSymbol = If(atSymbols, New tSymbol() {}).FirstOrDefault(Function(t) String.Compare(t.sSymbol, oManager.Symbol, True) = 0)
                 If oManager.NumPositions > 0 Then
                     With oManager.Positions(0)
@@ -708,7 +708,6 @@ Partial Public Class CTradePlanManager
                     ' On the basket's side: a Buy basket sells only what stands above the quantity held
                     ' before, a Sell Short basket covers only what stands below it; else nothing is.
                     fRest = HeldQuantity(oManager) - fHeld
-                    bLong = True
                     mcolBasketLong.TryGetValue(oPair.Key, bLong)
                     If (fRest > 0) <> bLong Then fRest = 0
                     If SellBasketPart(oManager.Positions(0), fRest, sError) Then SaveGrouping(oManager) Else mcolBaskets(oPair.Key) = oPair.Value

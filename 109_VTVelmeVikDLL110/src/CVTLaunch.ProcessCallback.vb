@@ -163,8 +163,9 @@ Partial Public Class CVTLaunch
         For nIndex As Integer = 0 To goWorld.GetAllSymbols(atSymbols) - 1
             Dim nSignal As Integer
             If String.Compare(atSymbols(nIndex).sGroup, sSymbol, True) <> 0 OrElse Not colSignals.TryGetValue(atSymbols(nIndex).sSymbol, nSignal) Then Continue For
-            If (CWorld.SignalOfCode(nSignal) And CWorld.LONG_SIGNALS) <> 0 Then stats.sig += 1
-            If (CWorld.SignalOfCode(nSignal) And CWorld.SHORT_SIGNALS) <> 0 Then stats.sig -= 1
+            Dim nEnum As enuSignals = CWorld.SignalOfCode(nSignal)
+            If (nEnum And CWorld.LONG_SIGNALS) <> 0 Then stats.sig += 1
+            If (nEnum And CWorld.SHORT_SIGNALS) <> 0 Then stats.sig -= 1
         Next
     End Sub
 
