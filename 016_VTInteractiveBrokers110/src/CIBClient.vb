@@ -3418,7 +3418,7 @@ Public Class CIBClient
                                                 moThreadSynch, _
                                                 moBrokerageDB, _
                                                 True _
-                                            )
+                                            ) With {.NotifyManager = moNotifyManager}
                     If HasFAProfile() Then CombineFAPositions()
                     ' mbConnected is set last. ConnectionClosed ignores drops while it is False,
                     ' and while it is False UpdatePortfolio writes position sizes into open

@@ -11,7 +11,7 @@ Partial Public Class CTradePlanManager
     Private Const INI_SECTION As String = "TradePlans"
     Private Const INI_ITEM_DEFAULT_TEMPLATE As String = "DefaultPlan"
     Private Const INI_SECTION_BASKET_HELD As String = "BasketHeld"
-    Private Const INI_SECTION_BASKET_LONG As String = "BasketLong"
+    Private Const INI_SECTION_BASKET_NET As String = "BasketNet"
     Private Const DEFAULT_TEMPLATE As String = "Default"
     Private Const GROUP_BASKET As String = "BASKET:"
     Private Const GROUP_THROTTLE As String = "THROTTLE:"
@@ -23,8 +23,8 @@ Partial Public Class CTradePlanManager
     Private ReadOnly mcolBaskets As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>The quantity each basket's symbol held before the basket traded it, by the same key.</summary>
     Private ReadOnly mcolBasketHeld As New Dictionary(Of String, Single)(StringComparer.OrdinalIgnoreCase)
-    ''' <summary>The side each basket's symbol was traded on (True: a Buy basket), by the same key.</summary>
-    Private ReadOnly mcolBasketLong As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>What the baskets together traded in each symbol (bought less sold short), by the same key; its sign is the side Close Basket undoes.</summary>
+    Private ReadOnly mcolBasketNet As New Dictionary(Of String, Single)(StringComparer.OrdinalIgnoreCase)
     Private mbPrivoTraAborted As Boolean
 
     ''' <summary>The broker's notification manager (its client hands it in), which tells the position events of a closed basket.</summary>
@@ -499,7 +499,7 @@ Partial Public Class CTradePlanManager
                 mcolBaskets(sKey) = sGrouping.Substring(GROUP_BASKET.Length)
                 Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
                 mcolBasketHeld(sKey) = oIni.LoadData(INI_SECTION_BASKET_HELD, sKey, 0.0F)
-                mcolBasketLong(sKey) = oIni.LoadData(INI_SECTION_BASKET_LONG, sKey, True)
+                mcolBasketNet(sKey) = oIni.LoadData(INI_SECTION_BASKET_NET, sKey, 0.0F)
                 oIni.Dispose()
             ElseIf sGrouping.StartsWith(GROUP_THROTTLE, StringComparison.OrdinalIgnoreCase) Then
                 tTrade = New TypeThrottleTrade
@@ -628,10 +628,11 @@ Partial Public Class CTradePlanManager
         If moBroker Is Nothing Then Return 0
         For Each tTrade As TypeThrottleTrade In colTrades
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
-            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)), tTrade.bLong)
+            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)), 0)
             mcolBaskets(sKey) = sBasket
             If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
                 nPlaced += 1
+                SetBasketHeld(sKey, mcolBasketHeld(sKey), mcolBasketNet(sKey) + If(tTrade.bLong, tTrade.nQuantity, -tTrade.nQuantity))
             Else
                 mcolBaskets.Remove(sKey)
                 SyvaNo.CLogUtils.LogIt(TL("The basket trade on '%1' could not be placed: %2", tTrade.oSymbol.sSymbol, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)
@@ -687,7 +688,7 @@ Partial Public Class CTradePlanManager
         Dim oManager As IPositionManager
         Dim fHeld As Single
         Dim fRest As Single
-        Dim bLong As Boolean
+        Dim fNet As Single
         If moBroker Is Nothing Then Exit Sub
         For Each oPair As KeyValuePair(Of String, String) In New List(Of KeyValuePair(Of String, String))(mcolBaskets)
             ' The key as CTradePlanUtils.CreateKey makes it: broker;account;symbol;country;exchange;type.
@@ -705,11 +706,12 @@ Partial Public Class CTradePlanManager
                     ' The position held before the basket stays: the symbol leaves the basket
                     ' before the sale of the rest, so the position keeps no basket grouping.
                     mcolBaskets.Remove(oPair.Key)
-                    ' On the basket's side: a Buy basket sells only what stands above the quantity held
-                    ' before, a Sell Short basket covers only what stands below it; else nothing is.
+                    ' On the side of the baskets' net part: bought, only what stands above the quantity
+                    ' held before is sold; sold short, only what stands below it is covered; else nothing is.
                     fRest = HeldQuantity(oManager) - fHeld
-                    mcolBasketLong.TryGetValue(oPair.Key, bLong)
-                    If (fRest > 0) <> bLong Then fRest = 0
+                    fNet = 0
+                    mcolBasketNet.TryGetValue(oPair.Key, fNet)
+                    If (fRest > 0) <> (fNet > 0) Then fRest = 0
                     If SellBasketPart(oManager.Positions(0), fRest, sError) Then SaveGrouping(oManager) Else mcolBaskets(oPair.Key) = oPair.Value
                 End If
             End If
@@ -733,13 +735,13 @@ Partial Public Class CTradePlanManager
         Return moBroker.OpenPositionCollection.Position(sAccount, sSymbol, sCountry, sExchange, nType)
     End Function
 
-    ''' <summary>The quantity held before the basket and the basket's side, also in the brokerage settings, where SetGroupings finds them after a restart.</summary>
-    Private Sub SetBasketHeld(ByVal sKey As String, ByVal fHeld As Single, ByVal bLong As Boolean)
+    ''' <summary>The quantity held before the basket and the baskets' net part, also in the brokerage settings, where SetGroupings finds them after a restart.</summary>
+    Private Sub SetBasketHeld(ByVal sKey As String, ByVal fHeld As Single, ByVal fNet As Single)
         mcolBasketHeld(sKey) = fHeld
-        mcolBasketLong(sKey) = bLong
+        mcolBasketNet(sKey) = fNet
         Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
         oIni.SaveData(INI_SECTION_BASKET_HELD, sKey, fHeld)
-        oIni.SaveData(INI_SECTION_BASKET_LONG, sKey, bLong)
+        oIni.SaveData(INI_SECTION_BASKET_NET, sKey, fNet)
         oIni.Dispose()
     End Sub
 

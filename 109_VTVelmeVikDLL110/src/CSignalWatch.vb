@@ -720,8 +720,9 @@ Public Class CSignalWatch
         Next
         atSymbolsLong = colLong.ToArray() : atSymbolsShort = colShort.ToArray()
         anSignalsLong = colLongSignals.ToArray() : anSignalsShort = colShortSignals.ToArray()
-        ReDim anPatternsLong(colLong.Count - 1) : ReDim asStrategiesLong(colLong.Count - 1)
-        ReDim anPatternsShort(colShort.Count - 1) : ReDim asStrategiesShort(colShort.Count - 1)
+        ' No pattern is read for a symbol: each is enuNone.
+        anPatternsLong = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colLong.Count).ToArray() : ReDim asStrategiesLong(colLong.Count - 1)
+        anPatternsShort = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colShort.Count).ToArray() : ReDim asStrategiesShort(colShort.Count - 1)
         For nIndex As Integer = 0 To colLong.Count - 1 : asStrategiesLong(nIndex) = sStrategy : Next
         For nIndex As Integer = 0 To colShort.Count - 1 : asStrategiesShort(nIndex) = sStrategy : Next
         bUseSecondList = False

@@ -445,9 +445,10 @@ Public Class CWorld
         End Set
     End Property
 
+    ''' <summary>The analysis of the main timeframe has run on every symbol's last bar, and no symbol waits for it (the process layer's answer).</summary>
     Public ReadOnly Property AnalysisComplete() As Boolean Implements IWorld.AnalysisComplete
         Get
-            Return Profile.AnalysisComplete
+            Return New VTProcess110.CProcessGlobals().AnalysisComplete()
         End Get
     End Property
 
@@ -458,8 +459,9 @@ Public Class CWorld
         End Get
     End Property
 
+    ''' <summary>The latest bar of the timeframe over the world's symbols, as the data server holds them (1/1/1900: none yet).</summary>
     Public Function DataLastBar(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date Implements IWorld.DataLastBar
-        Return Profile.DataLastBar(nPeriodicity, nCompression)
+        Return VTProcess110.modMain.goDataServer.DataLastBar(nPeriodicity, nCompression)
     End Function
 #End Region
 End Class

@@ -401,11 +401,12 @@ Public Class TradePlanJobsTests
     End Sub
 
     ''' <summary>
-    ''' A Sell Short basket over a long position (100 held, 150 sold short: 50 short), the program
-    ''' started again between: Close Basket covers what the basket sold, the 100 held before back.
+    ''' Two baskets on opposite sides over a long position (100 held, a Buy basket of 100, then a Sell
+    ''' Short basket of 150), the program started again between: the baskets together sold 50 short,
+    ''' and Close Basket covers it, the 100 held before back.
     ''' </summary>
     <Fact>
-    Public Sub CloseBasketCoversASellShortBasketTradedAgainstALongPosition()
+    Public Sub CloseBasketCoversWhatABuyAndALargerSellShortBasketSoldBelowALongPosition()
         Dim oMarket As New CMadeMarket
         oMarket.AddStock("ACME", 20)
         Dim oClient As IBrokerClient = PaperBroker(oMarket)
@@ -420,17 +421,19 @@ Public Class TradePlanJobsTests
         Assert.True(oClient.PlaceOrder(New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
             .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
             .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 20, .sAccountName = "Practice"}, sToken, Nothing), sToken)
+        For Each nSide As Integer In {0, 1}
+            fnTick()
+            Drive("frmBasket", Sub(f)
+                                   Choose(f, "cboSide", nSide)
+                                   Choose(f, "cboMethod", 2)
+                                   Ctl(f, "txtAmount").Text = If(nSide = 0, "2000", "3000")
+                                   Click(f, "cmdTrade")
+                                   Click(f, "cmdClose")
+                               End Sub)
+            oClient.TradePlanManager.DisplayBasketUI("Tech", {"ACME"}, {"US"}, {"NYSE"}, {enuSymbolType.enuSymbolTypeStock}, {"Acme"})
+        Next
         fnTick()
-        Drive("frmBasket", Sub(f)
-                               Choose(f, "cboSide", 1)
-                               Choose(f, "cboMethod", 2)
-                               Ctl(f, "txtAmount").Text = "3000"
-                               Click(f, "cmdTrade")
-                               Click(f, "cmdClose")
-                           End Sub)
-        oClient.TradePlanManager.DisplayBasketUI("Tech", {"ACME"}, {"US"}, {"NYSE"}, {enuSymbolType.enuSymbolTypeStock}, {"Acme"})
-        fnTick()
-        Assert.Equal({"Tech", "-50"}, fnHeld())
+        Assert.Equal({"Tech", "50"}, fnHeld())
         oClient.Disconnect()
         oClient = PaperTradingTests.ConnectedPaperBroker(New DAO.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath), oMarket)
         oClient.TradePlanManager.CloseBasket(False, "Tech", "Practice")

@@ -38,7 +38,7 @@ Public Class TradePlansBlockEditTests
     <Fact>
     Public Sub TheTradePlansBlockEditsItsTemplateAndTheStrategyKeepsIt()
         StrategiesToDoListTests.OpenExample()
-        File.Copy(Path.Combine(msDir, "..", "..", "..", "..", "out", "Strategies", "Plans.ots"), msPlans, True)
+        File.Copy(Path.Combine(msDir, "ExamplePlans.ots"), msPlans, True)
         Converted().mnuFileOpenProfileClick(modUtilityMain.goProfile.Name)
         Dim sErrors As String = LoggedErrors()
         ' Longs only, and a second step (it sells at market); the editor's OK saves the strategy.

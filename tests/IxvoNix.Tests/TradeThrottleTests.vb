@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Windows.Forms
 Imports ZenveLor
 Imports VelnoMex
@@ -70,7 +71,7 @@ Public Class TradeThrottleTests
     ''' <summary>
     ''' The analysis' masked codes in the strategy's table (103 modSignals' ID_ codes) are read as
     ''' their signals by the throttle's signal watch and by the group statistics: a short as a short,
-    ''' an Enter Long as a Pending Long, Exit and No Signal on neither side.
+    ''' an Enter Long as a Pending Long, Exit and No Signal on neither side; none with a chart pattern.
     ''' </summary>
     <Fact>
     Public Sub TheAnalysisSignalCodesAreReadAsTheirSignals()
@@ -84,7 +85,10 @@ Public Class TradeThrottleTests
                             goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', " & nAcme & ")")
                             goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('BOLT', " & nBolt & ")")
                             Dim atLong() As tSymbol = Nothing, atShort() As tSymbol = Nothing, anLong() As enuSignals = Nothing, anShort() As enuSignals = Nothing
-                            goBrokerManager.OTUtility.GetCurrentSignalsAndPatterns(atLong, anLong, Nothing, Nothing, atShort, anShort, Nothing, Nothing, False)
+                            Dim anPatternsLong() As enuPatternDirection = Nothing, anPatternsShort() As enuPatternDirection = Nothing
+                            goBrokerManager.OTUtility.GetCurrentSignalsAndPatterns(atLong, anLong, anPatternsLong, Nothing, atShort, anShort, anPatternsShort, Nothing, False)
+                            ' No symbol has a chart pattern (the throttle counts any other value as one).
+                            Assert.All(anPatternsLong.Concat(anPatternsShort), Sub(n) Assert.Equal(enuPatternDirection.enuNone, n))
                             Dim tStats As New TSTATS
                             goOTProcessCallback.CalculateGroupStatisticsPC("Made", "", "", enuSymbolType.enuSymbolTypeStock, enuSymbolClass.enuGroup, "", enuPeriodicity.enuPeriodDaily, 1, "All Strategies", False, Nothing, tStats)
                             Return atLong.Select(Function(t, n) "L " & t.sSymbol & " " & anLong(n).ToString()).Concat(atShort.Select(Function(t, n) "S " & t.sSymbol & " " & anShort(n).ToString())) _
@@ -96,6 +100,85 @@ Public Class TradeThrottleTests
             Assert.Equal({"Made 0"}, fnSignals(ID_NOSIG, ID_DASH))
         Finally
             If bTable Then goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] IN ('ACME', 'BOLT')") Else goGlobals.gdbProfile.Execute("DROP TABLE " & TABLE)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Enable AutoTrade on a profile on the feed with Minutes 1 analysed, IBM's long and MSFT's short
+    ''' signal, a trading window of a few seconds with Close Trades at End Time: the throttle's timer
+    ''' places both trades at the window's start (the world's last 1-minute bar and its finished
+    ''' analysis let it) and closes them at its end (in the session the positions are sold, outside it
+    ''' the orders waiting for the open are cancelled).
+    ''' </summary>
+    <Fact>
+    Public Sub AutoTradeEntersTheSignalsAtTheWindowsStartAndClosesThemAtItsEnd()
+        Program.Main()
+        Dim sErrors As String = LoggedErrors()
+        Converted().mnuFileNewClick(Path.Combine(msDir, "PROFILES", "AutoTrade.vtp"))
+        goGlobals.goIni.SaveData("Data Settings", "RTService", "omniData")
+        Dim oBroker As IBrokerClient = goBrokerManager.DefaultBroker
+        Dim sDefault As String = oBroker.DefaultAccount.AccountName
+        oBroker.SetDefaultAccount("Paper Account")
+        Dim asBefore() As String = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Select(Function(o) o.Token).ToArray()
+        Dim oThrottle As frmThrottleBase = Nothing
+        Try
+            For Each sSymbol As String In {"IBM", "MSFT"}
+                WhenShown(Function(f) f.Text = "Add Symbol", Sub(f)
+                                                                 Controls(f).OfType(Of TextBox)().Single().Text = sSymbol
+                                                                 Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                                                             End Sub)
+                Converted().mnuPopupAddSymbolClick()
+            Next
+            ' Edit > Timeframes: Minutes 1 analysed; the feed initialized (the world's last 1-minute bar comes); the analysis forced for all.
+            StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                {"frmTimeframes", Sub(oForm)
+                                      oForm.Controls.OfType(Of DataGridView)().Single().Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(0).Value) = "Minutes" AndAlso CStr(r.Cells(1).Value) = "1").Cells(2).Value = True
+                                      oForm.AcceptButton.PerformClick()
+                                  End Sub}}, Sub() Item("mnuEditVotePCs").PerformClick())
+            Item("mnuToolsInitializeDatafeed").PerformClick()
+            Assert.True(WaitFor(Function() goWorld.DataLastBar(enuPeriodicity.enuPeriodMinutes, 1) > #1/1/1970# AndAlso goWorld.DataLastBar(enuPeriodicity.enuPeriodDaily, 1) > #1/1/1970#, 60), "no 1-minute bar")
+            StrategiesToDoListTests.WithWindows(New Dictionary(Of String, Action(Of Form)) From {
+                {"frmToDoList", Sub(oForm)
+                                    CType(Ctl(oForm, "optForceForAll"), RadioButton).Checked = True
+                                    CType(Ctl(oForm, "cmdAnalyze"), Button).PerformClick()
+                                    oForm.Close()
+                                End Sub}}, Sub() Item("mnuEditToDoList").PerformClick())
+            goOTProcessCallback.ProcessCommands(False, True)
+            Const TABLE As String = "[FocusList_All Strategies_2_1]"
+            goGlobals.gdbProfile.Execute("DELETE FROM " & TABLE & " WHERE [Symbol] IN ('IBM', 'MSFT')")
+            goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('IBM', " & ID_LONG & ")")
+            goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('MSFT', " & ID_SHORT & ")")
+
+            Converted().mnuViewTradeThrottleClick()
+            Assert.True(WaitFor(Function()
+                                    oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
+                                    Return oThrottle IsNot Nothing
+                                End Function), LoggedErrors())
+            ' Longs and shorts at 1:1 (shorts need View > Second List).
+            Item("mnuViewList2").PerformClick()
+            CType(Ctl(oThrottle, "trkLSRatio"), TrackBar).Value = 3
+            ' "...": the window from 5 s ahead to 25 s ahead, its trades closed at its end.
+            WhenShown(Function(f) f.GetType().Name = "frmThrottleAutoTradeSettings", Sub(f)
+                                                                                          CType(Ctl(f, "dtStartTime"), DateTimePicker).Value = Now.AddSeconds(5)
+                                                                                          CType(Ctl(f, "dtEndTime"), DateTimePicker).Value = Now.AddSeconds(25)
+                                                                                          CType(Ctl(f, "chkCloseRTTrades"), CheckBox).Checked = True
+                                                                                          CType(Ctl(f, "cmdOK"), Button).PerformClick()
+                                                                                      End Sub)
+            CType(Ctl(oThrottle, "cmdAutoTradeSettings"), Button).PerformClick()
+            oThrottle.chkEnableAutoTrade.Checked = True
+            Dim fnOrders = Function() oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Where(Function(o) o.AccountName = "Paper Account" AndAlso Not asBefore.Contains(o.Token)).ToList()
+            Assert.True(WaitFor(Function() fnOrders().Count >= 2, 20), LoggedErrors())
+            Assert.Equal({"IBM enuBuy", "MSFT enuSellShort"}, fnOrders().Take(2).Select(Function(o) o.Symbol & " " & o.OrderAction.ToString()).OrderBy(Function(s) s).ToArray())
+            Dim fnHeld = Function(s As String) oBroker.OpenOrderCollection.Orders.Any(Function(o) o.Symbol = s) OrElse
+                             oBroker.OpenPositionCollection.SubPositionsByAccount("Paper Account").Any(Function(p) p.Symbol = s AndAlso p.AggregateQuantity <> 0)
+            Assert.True(WaitFor(Function() goBrokerManager.TradePlanManager.ThrottleTrades.Count = 0 AndAlso Not fnHeld("IBM") AndAlso Not fnHeld("MSFT"), 40), LoggedErrors())
+            Assert.Equal(sErrors, LoggedErrors())
+        Finally
+            If oThrottle IsNot Nothing Then CloseWindow(oThrottle) : Item("mnuViewList2").PerformClick()
+            oBroker.SetDefaultAccount(sDefault)
+            Item("mnuToolsDisconnect").PerformClick()
+            goGlobals.goIni.SaveData("Data Settings", "RTService", "None")
+            Converted().mnuFileOpenProfileClick("Default")
         End Try
     End Sub
 
