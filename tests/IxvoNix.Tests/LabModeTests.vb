@@ -50,9 +50,10 @@ Public Class LabModeTests
             CType(Ctl(oBrokerWindow, "cmdPlaceOrder"), Button).PerformClick()
             Assert.Equal(1, oClient.OpenOrderCollection.NumOrders)
 
+            ' Play's first step, taken here with its timer paused (a tick of its own would take a second one).
             Converted().mnuPopupPlaybackPlayClick()
-            Converted().tmrAnimationTimer()
             Converted().mnuPopupPlaybackPauseClick()
+            Converted().tmrAnimationTimer()
             Assert.Equal(#6/1/2023#, goGlobals.LabMarketDate.Date)
             Assert.Equal(0, oClient.OpenOrderCollection.NumOrders)
             Dim oPosition As IPositionManager = oClient.OpenPositionCollection.Position("SimulationMode", "ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
@@ -82,9 +83,10 @@ Public Class LabModeTests
             tTrade.oSymbol.sSymbol = "BOLT" : tTrade.oSymbol.sCountry = "US" : tTrade.oSymbol.sExchange = "NASDAQ" : tTrade.oSymbol.nSymbolType = enuSymbolType.enuSymbolTypeStock
             Dim colTrades As New SortedList(Of String, TypeThrottleTrade) From {{"BOLT", tTrade}}
             goBrokerManager.DefaultBroker.TradePlanManager.SubmitPrivoTraTrades(colTrades, False, "", False)
+            ' Play's first step, taken here with its timer paused (a tick of its own would take a second one).
             Converted().mnuPopupPlaybackPlayClick()
-            Converted().tmrAnimationTimer()
             Converted().mnuPopupPlaybackPauseClick()
+            Converted().tmrAnimationTimer()
             Assert.NotNull(goBrokerManager.DefaultBroker.OpenPositionCollection.Position("SimulationMode", "BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock))
             Assert.Equal(1, goBrokerManager.DefaultBroker.TradePlanManager.ThrottleTrades.Count)
 
