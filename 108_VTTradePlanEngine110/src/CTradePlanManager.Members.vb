@@ -625,14 +625,21 @@ Partial Public Class CTradePlanManager
     Friend Function TradeBasket(ByVal sBasket As String, ByVal colTrades As List(Of TypeThrottleTrade), ByVal sTemplate As String, ByRef sError As String) As Integer
         Dim nPlaced As Integer
         Dim sKey As String
+        Dim fHeld As Single
+        Dim fNet As Single
         If moBroker Is Nothing Then Return 0
         For Each tTrade As TypeThrottleTrade In colTrades
             sKey = CTradePlanUtils.CreateKey(msBroker, tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)
-            If Not mcolBaskets.ContainsKey(sKey) Then SetBasketHeld(sKey, HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)), 0)
+            ' What the symbol held before its first basket, and the baskets' part so far (none for one joining now).
+            If mcolBaskets.ContainsKey(sKey) Then
+                fHeld = mcolBasketHeld(sKey) : fNet = mcolBasketNet(sKey)
+            Else
+                fHeld = HeldQuantity(OpenPosition(tTrade.sAccount, tTrade.oSymbol.sSymbol, tTrade.oSymbol.sCountry, tTrade.oSymbol.sExchange, tTrade.oSymbol.nSymbolType)) : fNet = 0
+            End If
             mcolBaskets(sKey) = sBasket
             If PlaceTrade(tTrade, sTemplate, IOrder.enuTimeInForce.enuGTC, sError) Then
                 nPlaced += 1
-                SetBasketHeld(sKey, mcolBasketHeld(sKey), mcolBasketNet(sKey) + If(tTrade.bLong, tTrade.nQuantity, -tTrade.nQuantity))
+                SetBasketHeld(sKey, fHeld, fNet + If(tTrade.bLong, tTrade.nQuantity, -tTrade.nQuantity))
             Else
                 mcolBaskets.Remove(sKey)
                 SyvaNo.CLogUtils.LogIt(TL("The basket trade on '%1' could not be placed: %2", tTrade.oSymbol.sSymbol, sError), SyvaNo.CLogUtils.enuLogFrequency.enuNormal)

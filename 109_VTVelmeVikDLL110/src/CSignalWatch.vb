@@ -721,10 +721,8 @@ Public Class CSignalWatch
         atSymbolsLong = colLong.ToArray() : atSymbolsShort = colShort.ToArray()
         anSignalsLong = colLongSignals.ToArray() : anSignalsShort = colShortSignals.ToArray()
         ' No pattern is read for a symbol: each is enuNone.
-        anPatternsLong = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colLong.Count).ToArray() : ReDim asStrategiesLong(colLong.Count - 1)
-        anPatternsShort = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colShort.Count).ToArray() : ReDim asStrategiesShort(colShort.Count - 1)
-        For nIndex As Integer = 0 To colLong.Count - 1 : asStrategiesLong(nIndex) = sStrategy : Next
-        For nIndex As Integer = 0 To colShort.Count - 1 : asStrategiesShort(nIndex) = sStrategy : Next
+        anPatternsLong = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colLong.Count).ToArray() : asStrategiesLong = Enumerable.Repeat(sStrategy, colLong.Count).ToArray()
+        anPatternsShort = Enumerable.Repeat(ZenveLor.enuPatternDirection.enuNone, colShort.Count).ToArray() : asStrategiesShort = Enumerable.Repeat(sStrategy, colShort.Count).ToArray()
         bUseSecondList = False
     End Sub
 

@@ -9,6 +9,17 @@ Imports VelnoMex
 ''' </summary>
 Public Class TradeThrottleTests
 
+    ''' <summary>View > Trade Throttle: its window, once shown.</summary>
+    Private Shared Function OpenThrottle() As frmThrottleBase
+        Dim oThrottle As frmThrottleBase = Nothing
+        Converted().mnuViewTradeThrottleClick()
+        Assert.True(WaitFor(Function()
+                                oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
+                                Return oThrottle IsNot Nothing
+                            End Function), LoggedErrors())
+        Return oThrottle
+    End Function
+
     ''' <summary>
     ''' ENTER Trades, longs only, on ACME's long signal (the analysis' all-strategies table) shows
     ''' the trades' window: 5% of the default account's 100,000 over ACME's last close (29.75) is
@@ -34,11 +45,7 @@ Public Class TradeThrottleTests
         goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('ACME', " & ID_LONG & ")")
         Dim oThrottle As frmThrottleBase = Nothing
         Try
-            Converted().mnuViewTradeThrottleClick()
-            Assert.True(WaitFor(Function()
-                                    oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
-                                    Return oThrottle IsNot Nothing
-                                End Function), LoggedErrors())
+            oThrottle = OpenThrottle()
             CType(Ctl(oThrottle, "trkLSRatio"), TrackBar).Value = 6
             Dim sShown As String = Nothing
             Dim oTimer As New Timer With {.Interval = 100}
@@ -149,11 +156,7 @@ Public Class TradeThrottleTests
             goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('IBM', " & ID_LONG & ")")
             goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('MSFT', " & ID_SHORT & ")")
 
-            Converted().mnuViewTradeThrottleClick()
-            Assert.True(WaitFor(Function()
-                                    oThrottle = OpenForms(Of frmThrottleBase)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "frmTradeThrottle")
-                                    Return oThrottle IsNot Nothing
-                                End Function), LoggedErrors())
+            oThrottle = OpenThrottle()
             ' Longs and shorts at 1:1 (shorts need View > Second List).
             Item("mnuViewList2").PerformClick()
             CType(Ctl(oThrottle, "trkLSRatio"), TrackBar).Value = 3
