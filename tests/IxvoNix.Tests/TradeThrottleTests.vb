@@ -127,7 +127,7 @@ Public Class TradeThrottleTests
         Dim sDefault As String = oBroker.DefaultAccount.AccountName
         oBroker.SetDefaultAccount("Paper Account")
         Dim asBefore() As String = oBroker.HistOrderCollection.Orders.Concat(oBroker.OpenOrderCollection.Orders).Select(Function(o) o.Token).ToArray()
-        Dim oThrottle As frmThrottleBase = Nothing
+        Dim oThrottle As frmThrottleBase = Nothing, bSecondList As Boolean
         Try
             For Each sSymbol As String In {"IBM", "MSFT"}
                 WhenShown(Function(f) f.Text = "Add Symbol", Sub(f)
@@ -157,8 +157,9 @@ Public Class TradeThrottleTests
             goGlobals.gdbProfile.Execute("INSERT INTO " & TABLE & " ([Symbol], [Sig]) VALUES ('MSFT', " & ID_SHORT & ")")
 
             oThrottle = OpenThrottle()
-            ' Longs and shorts at 1:1 (shorts need View > Second List).
-            Item("mnuViewList2").PerformClick()
+            ' Longs and shorts at 1:1 (shorts need View > Second List, shown unless another test left it shown).
+            bSecondList = Not VTProcess110.modMain.goUserInterface.FocusList2Visible
+            If bSecondList Then Item("mnuViewList2").PerformClick()
             CType(Ctl(oThrottle, "trkLSRatio"), TrackBar).Value = 3
             ' "...": the window from 5 s ahead to 25 s ahead, its trades closed at its end.
             WhenShown(Function(f) f.GetType().Name = "frmThrottleAutoTradeSettings", Sub(f)
@@ -177,7 +178,8 @@ Public Class TradeThrottleTests
             Assert.True(WaitFor(Function() goBrokerManager.TradePlanManager.ThrottleTrades.Count = 0 AndAlso Not fnHeld("IBM") AndAlso Not fnHeld("MSFT"), 40), LoggedErrors())
             Assert.Equal(sErrors, LoggedErrors())
         Finally
-            If oThrottle IsNot Nothing Then CloseWindow(oThrottle) : Item("mnuViewList2").PerformClick()
+            If oThrottle IsNot Nothing Then CloseWindow(oThrottle)
+            If bSecondList Then Item("mnuViewList2").PerformClick()
             oBroker.SetDefaultAccount(sDefault)
             Item("mnuToolsDisconnect").PerformClick()
             goGlobals.goIni.SaveData("Data Settings", "RTService", "None")
