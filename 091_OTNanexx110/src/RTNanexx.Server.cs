@@ -595,6 +595,9 @@ public partial class RTNanexx
 			}
 			mdLastCheckedInterest = DateTime.Now;
 		}
+		catch(ThreadAbortException)
+		{
+		}
 		catch(System.Exception exc)
 		{
 			modOTError.LogError(exc, exc.GetHashCode(), exc.Message, exc.StackTrace, true);

@@ -627,8 +627,13 @@ Partial Public Class CVTMain
     End Sub
 
     Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
-        ' A new profile, the file named in the main window's save dialog (none when cancelled), made empty and opened.
+        ' A new profile, the file named in the main window's save dialog (none when cancelled), made empty and opened;
+        ' a profile of that name, whose replacement the dialog asked, is replaced, other than the open one.
         If Len(sProfile) = 0 Then Exit Sub
+        If IO.File.Exists(sProfile) Then
+            If String.Compare(IO.Path.GetFullPath(sProfile), IO.Path.GetFullPath(goProfile.ProfileDatabase), True) = 0 Then MsgBox(TL("The open profile can't be replaced."), MsgBoxStyle.Exclamation) : Exit Sub
+            IO.File.Delete(sProfile)
+        End If
         CType(moLaunch, IOTProcessCallback).UpdateProfile(sProfile)
         RefreshFocusList()
     End Sub

@@ -44,6 +44,25 @@ Public Class MenuTestsFileHelpTest
     End Function
 
     <Fact>
+    Public Sub FileNewOverAnotherProfileMakesItEmptyAndOverTheOpenOneIsRefused()
+        Program.Main()
+        Dim sReplaced As String = Path.Combine(msDir, "PROFILES", "Replaced.vtp")
+        Converted().mnuFileOpenProfileClick("Default")
+        Converted().mnuFileSaveAsClick(sReplaced)
+        Assert.NotEmpty(FocusListSymbols())
+
+        ' The open profile is not replaced: its symbols stay.
+        Assert.NotNull(Answer("OK", Sub() Converted().mnuFileNewClick(sReplaced)))
+        Assert.NotEmpty(FocusListSymbols())
+        ' Another profile of the name (the save dialog asked its replacement) becomes a new empty one.
+        Converted().mnuFileOpenProfileClick("Default")
+        Converted().mnuFileNewClick(sReplaced)
+        Assert.Equal("Replaced", modUtilityMain.goProfile.Name)
+        Assert.Empty(FocusListSymbols())
+        Converted().mnuFileOpenProfileClick("Default")
+    End Sub
+
+    <Fact>
     Public Sub FileProfilesImportsPrintReportsAndExit()
         Dim oMain As IxvoNix.mdiMain = Program.Main()
         Dim sProfiles As String = Path.Combine(msDir, "PROFILES")
