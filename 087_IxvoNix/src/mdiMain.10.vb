@@ -398,6 +398,12 @@ Partial Public Class mdiMain
 
     Private Sub CloseMe() Implements ZenveLor.IVTMDIMainUI.CloseMe
         Me.Close()
+        ' Where File > Exit came in the messages a DoEvents pumps (a feed event's), Mono's DoEvents takes the quit
+        ' message that the closed window posted for the application's message loop, which would wait for it on;
+        ' the loop waits no more for this window, and a quit is posted until the loop has it.
+        My.Application.ApplicationContext.MainForm = Nothing
+        Dim oQuit As New System.Windows.Forms.Timer With {.Interval = 100, .Enabled = True}
+        AddHandler oQuit.Tick, Sub() Application.ExitThread()
     End Sub
 
     Private Sub CloseAllFloatingCharts() Implements ZenveLor.IVTMDIMainUI.CloseAllFloatingCharts
