@@ -615,11 +615,16 @@ Partial Public Class CVTMain
         oForm.DisplayForm()
     End Sub
 
+    ''' <summary>The file is the open profile's (which File > Delete and File > New leave as it is).</summary>
+    Private Function IsOpenProfile(ByVal sPath As String) As Boolean
+        Return String.Compare(IO.Path.GetFullPath(sPath), IO.Path.GetFullPath(goProfile.ProfileDatabase), True) = 0
+    End Function
+
     Public Sub mnuFileDeleteClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileDeleteClick
         ' The profile chosen in the main window's dialog (none when cancelled), other than the open one, is deleted.
         Dim sPath As String = sProfile
         If Len(sPath) = 0 Then Exit Sub
-        If String.Compare(IO.Path.GetFullPath(sPath), IO.Path.GetFullPath(goProfile.ProfileDatabase), True) = 0 Then MsgBox(TL("The open profile can't be deleted."), MsgBoxStyle.Exclamation) : Exit Sub
+        If IsOpenProfile(sPath) Then MsgBox(TL("The open profile can't be deleted."), MsgBoxStyle.Exclamation) : Exit Sub
         If MsgBox(TL("Delete the profile %1?", IO.Path.GetFileNameWithoutExtension(sPath)), MsgBoxStyle.YesNo Or MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
         IO.File.Delete(sPath)
         moUI.InitializeProfileList()
@@ -631,7 +636,7 @@ Partial Public Class CVTMain
         ' a profile of that name, whose replacement the dialog asked, is replaced, other than the open one.
         If Len(sProfile) = 0 Then Exit Sub
         If IO.File.Exists(sProfile) Then
-            If String.Compare(IO.Path.GetFullPath(sProfile), IO.Path.GetFullPath(goProfile.ProfileDatabase), True) = 0 Then MsgBox(TL("The open profile can't be replaced."), MsgBoxStyle.Exclamation) : Exit Sub
+            If IsOpenProfile(sProfile) Then MsgBox(TL("The open profile can't be replaced."), MsgBoxStyle.Exclamation) : Exit Sub
             IO.File.Delete(sProfile)
         End If
         CType(moLaunch, IOTProcessCallback).UpdateProfile(sProfile)
