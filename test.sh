@@ -13,8 +13,10 @@ TESTS=$(grep -oE 'tests\\[A-Za-z.]+\\[A-Za-z.]+\.Tests\.vbproj' VelmeVik.sln | s
 MONO_IOMAP=all MONO_ENV_OPTIONS=--debug xvfb-run -a -n $((100 + RANDOM % 800)) bash -c '
 FAILED=0
 for TEST in "${@:2}"; do
-    timeout -k 30 1500 mono "$1" "$TEST" -noshadow -parallel none; RC=$?
-    if [ $RC -gt 123 ]; then timeout -k 30 1500 mono "$1" "$TEST" -noshadow -parallel none; RC=$?; fi
+    for TRY in 1 2; do
+        timeout -k 30 1500 mono "$1" "$TEST" -noshadow -parallel none; RC=$?
+        [ $RC -gt 123 ] || break
+    done
     [ $RC -eq 0 ] || FAILED=1
 done
 exit $FAILED' bash "$RUNNER" $TESTS
