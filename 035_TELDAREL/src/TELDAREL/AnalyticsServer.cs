@@ -74,7 +74,7 @@ namespace TELDAREL
 
 		/// <summary>
 		/// Bit and Boolean both map to bool, so a round trip through SystemTypeToDataType turns Bit
-		/// into Boolean. Decimal and Unknown hit the default branch, which is caught here, logged,
+		/// into Boolean. Unknown hits the default branch, which is caught here, logged,
 		/// and yields null rather than an exception.
 		/// </summary>
 		public static Type DataTypeToSystemType(enuDataType scanType)
@@ -91,6 +91,7 @@ namespace TELDAREL
 					case enuDataType.Int64: { return typeof(long); }
 					case enuDataType.Float: { return typeof(float); }
 					case enuDataType.Double: { return typeof(double); }
+					case enuDataType.Decimal: { return typeof(decimal); }
 					case enuDataType.String: { return typeof(string); }
 					case enuDataType.DateTime: { return typeof(DateTime); }
 					default: { throw new System.ArgumentOutOfRangeException("DataType not recognized: " + scanType); }
@@ -136,7 +137,7 @@ namespace TELDAREL
 		private object moState;
 		private AsyncCallback moCallback;
 		private bool mbCompleted;
-		private System.Threading.AutoResetEvent moWaitHandle;
+		private System.Threading.ManualResetEvent moWaitHandle;
 
 		private System.Threading.ReaderWriterLock moSyncLock;
 
@@ -153,7 +154,7 @@ namespace TELDAREL
 				this.moSyncLock.AcquireWriterLock(LOCK_TIMEOUT);
 				try
 				{
-					this.moWaitHandle = new System.Threading.AutoResetEvent(false);
+					this.moWaitHandle = new System.Threading.ManualResetEvent(false);
 					this.mbCompleted = false;
 				}
 				finally
@@ -222,8 +223,8 @@ namespace TELDAREL
 		}
 
 		/// <summary>
-		/// Sets the flag and the handle together under the writer lock. The handle is an
-		/// AutoResetEvent, so one successful wait resets it and a second waiter blocks.
+		/// Sets the flag and the handle together under the writer lock. The handle is a
+		/// ManualResetEvent, so it stays signalled for every waiter.
 		/// </summary>
 		public void SignalCompletion()
 		{
