@@ -41,6 +41,7 @@ namespace TELDAREL.AnalyticsServer
         private Boolean m_closing;
         private Thread moKeepAliveThread;
         private ReaderWriterLockSlim moKeepAliveThreadLock;
+        private readonly Object moReconnectLock = new Object();
         ManualResetEvent moEventTerminate;
         #endregion Members
 
@@ -415,14 +416,17 @@ namespace TELDAREL.AnalyticsServer
             if (m_closing)
                 return;
 
-            CloseProxy();
+            lock (moReconnectLock)
+            {
+                CloseProxy();
 
-            if (m_closing)
-                return;
+                if (m_closing)
+                    return;
 
-            // Throws if the reconnect fails; the keep-alive loop catches this and retries next
-            // interval.
-            ConnectInternal();
+                // Throws if the reconnect fails; the keep-alive loop catches this and retries next
+                // interval.
+                ConnectInternal();
+            }
 
             if (m_closing)
                 return;
