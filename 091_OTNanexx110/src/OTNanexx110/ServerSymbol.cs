@@ -333,7 +333,7 @@ namespace OTNanexx110
       try
       {
         foreach (Symbol oSymbol in mlistClientSymbols)        
-          oSymbol.PublishFields(oClient, oSymbol.ClientId, nNumFields, anTradeFieldIds, aoTradeFieldValues, false);
+          oSymbol.PublishFields(oClient, oSymbol.ClientId, nNumFields, anTradeFieldIds, aoTradeFieldValues, bCorrection);
         
       }
       finally
