@@ -243,7 +243,7 @@ namespace VTServer110
                         while (mlistContractsData.ContainsKey(nextcontractinfo.Symbol) == false)
                         {
                             ++nInc;
-                            if ((j + nInc) >= (mlistContracts.Count - 1))
+                            if ((j + nInc) >= mlistContracts.Count)
                             {
                                 nextcontractinfo = null;
                                 break;
@@ -319,7 +319,7 @@ namespace VTServer110
                                 matBars[nNumBars].tQuote.fVolume = data.Volume[i];
                             }
                         }
-                        else if ((bseen == true || data.Date[i] > contractinfo.FirstNotice) && data.Date[i] <= contractinfo.ExpirationDate)
+                        else if (nextdata != null && (bseen == true || data.Date[i] > contractinfo.FirstNotice) && data.Date[i] <= contractinfo.ExpirationDate)
                         {
                             nTmpIndex = GetDateIndex(data.Date[i], nextdata, nTmpIndex, true);
                             if (nTmpIndex < 0)
@@ -362,7 +362,11 @@ namespace VTServer110
                                 matBars[nNumBars].tQuote.fClose = nextdata.Close[nTmpIndex];
                                 matBars[nNumBars].tQuote.fVolume = nextdata.Volume[nTmpIndex];
                             }
+                            else
+                                continue;
                         }
+                        else
+                            continue;
 
                         ++nNumBars;
                     }
