@@ -48,6 +48,11 @@ namespace OmniVest
 		// to prevent unnecessary reconnection attempts.
 		//
 		private volatile bool m_closing;
+
+		//
+		// serializes proxy teardown and rebuild between threads
+		//
+		private readonly object m_reconnectLock = new object();
  
 		public OmniVestPublisherAPI()
 		{
@@ -390,22 +395,25 @@ namespace OmniVest
 		/// </summary>
 		public void TryReconnect()
 		{
-			if (m_closing) { return; }
+			lock (m_reconnectLock)
+			{
+				if (m_closing) { return; }
  
-			// Try to close old proxy (even faulted ones)
-			CloseProxy();
+				// Try to close old proxy (even faulted ones)
+				CloseProxy();
  
-			if (m_closing) { return; }
+				if (m_closing) { return; }
  
-			// Renew connection
-			ConnectInternal();
-			if (m_closing) { return; }
+				// Renew connection
+				ConnectInternal();
+				if (m_closing) { return; }
  
-			LoginInternal();
-			if (m_closing) { return; }
+				LoginInternal();
+				if (m_closing) { return; }
  
-			// Connected
-			base.Connected();
+				// Connected
+				base.Connected();
+			}
 		}
  
 		public void AbortConnection()
@@ -478,14 +486,18 @@ namespace OmniVest
 				}
 				catch (Exception ex)
 				{
-					// For every service call the pattern is the same: log, reconnect, then rethrow
+					// For every service call the pattern is the same: log, reconnect (not after a
+					// result in which the server reports a failure), then rethrow
 					// to the outer catch, which logs again and returns a default value (null or
 					// false). Callers never see the exception and must treat null or false as
 					// failure. If the reconnect itself throws, that exception replaces the
 					// original one.
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -518,7 +530,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -553,7 +568,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -587,7 +605,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -620,7 +641,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -656,7 +680,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -692,7 +719,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -725,7 +755,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -760,7 +793,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -791,7 +827,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -869,7 +908,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
@@ -919,7 +961,10 @@ namespace OmniVest
 				{
 					modOTError.LogException(ex, !(ex is FaultException));
 					// Try reconnect
-					this.TryReconnect();
+					if (!(ex is ApplicationException))
+					{
+						this.TryReconnect();
+					}
 					throw;
 				}
 			}
