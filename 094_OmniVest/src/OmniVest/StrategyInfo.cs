@@ -80,11 +80,14 @@ namespace OmniVest
             {
                 // Field<T> throws on a missing column or a DBNull in a non-nullable type. The
                 // catch then logs it and leaves the remaining fields at their defaults.
+                this.OpeningOrders = new List<OrderInfo>();
+                this.ClosingOrders = new List<OrderInfo>();
+                this.OpenPositions = new List<PositionInfo>();
                 this.Id = strategyRow.Field<int>("StrategyId");
                 this.Name = strategyRow.Field<string>("StrategyName");
-                this.RunListId = strategyRow.Field<int>("RunListId");
-                this.BaseListId = strategyRow.Field<int>("BaseListId");
-                this.LastOrderDate = strategyRow.Field<DateTime>("LastOrderDate");
+                this.RunListId = strategyRow.Field<int?>("RunListId") ?? default(int);
+                this.BaseListId = strategyRow.Field<int?>("BaseListId") ?? default(int);
+                this.LastOrderDate = strategyRow.Field<DateTime?>("LastOrderDate") ?? default(DateTime);
                 this.Profile = strategyRow.Field<string>("Profile");
                 int firstDashIndex = Name.IndexOf('-');
                 if (firstDashIndex >= 0)
@@ -95,7 +98,7 @@ namespace OmniVest
                 {
                     this.FileName = Name;
                 }
-                // The order and position lists are not created on this path and stay null.
+                // The order and position lists are created empty at the start of this path.
                 this.Allocation = 1.0;
             }
             catch (Exception ex)
