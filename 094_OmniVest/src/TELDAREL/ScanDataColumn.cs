@@ -77,14 +77,14 @@ namespace TELDAREL
                     return typeof(float);
                 case enuScanDataType.Double:
                     return typeof(double);
+                case enuScanDataType.Decimal:
+                    return typeof(decimal);
                 case enuScanDataType.String:
                     return typeof(string);
                 case enuScanDataType.DateTime:
                     return typeof(DateTime);
                 default:
-                    // Any value without a case throws here, including Decimal, which the reverse
-                    // mapping can produce. Types produced by the reverse mapping are therefore not
-                    // guaranteed to map back.
+                    // Any value without a case throws here.
                     throw new ArgumentOutOfRangeException("ScanDataType not recognized: " + scanType);
             }
         }
