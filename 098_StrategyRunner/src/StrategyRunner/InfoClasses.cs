@@ -102,9 +102,8 @@ namespace StrategyRunner
     }
 
     /// <summary>
-    /// PublisherPosition is a flat copy of a position for publishing; its CompareTo casts the other
-    /// object to PositionInfo, so it is compared against positions, not against another
-    /// PublisherPosition.
+    /// PublisherPosition is a flat copy of a position for publishing; its CompareTo accepts a
+    /// PositionInfo or another PublisherPosition, which is first copied into a Position.
     /// </summary>
     [DataContract]
     public class PublisherPosition : IComparable
@@ -465,9 +464,20 @@ namespace StrategyRunner
         {
             try
             {
-                // The cast throws InvalidCastException for anything other than a PositionInfo;
+                // A PublisherPosition is copied into a Position first. The cast throws
+                // InvalidCastException for anything else that is not a PositionInfo;
                 // that is logged and 0 is returned, so mismatched objects compare as equal.
-                PositionInfo positionInfo = (PositionInfo)obj;
+                PositionInfo positionInfo;
+                PublisherPosition other = obj as PublisherPosition;
+                if (other != null)
+                {
+                    positionInfo = new Position(other.StrategyId, other.StrategyName, other.TradePlanName, other.Symbol);
+                    other.CopyTo(positionInfo);
+                }
+                else
+                {
+                    positionInfo = (PositionInfo)obj;
+                }
 
                 // Fields are compared in a fixed order of priority: identity first (symbol,
                 // strategy, entry date), then prices, quantities and P&L. Reordering these steps
