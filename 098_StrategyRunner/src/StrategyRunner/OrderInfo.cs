@@ -643,6 +643,14 @@ namespace StrategyRunner
 			if (Symbol != null)
 				m_key = (StrategyId.ToString("0") + ";" + Symbol.Key + ";" + Date.ToString("yyyyMMddHHmmss.fff"));
 		}
+
+		[OnDeserialized]
+		private void OnDeserialized(StreamingContext context)
+		{
+			if (m_key == null)
+				m_key = string.Empty;
+			BuildKey();
+		}
 		#region Private
 
 		/// <summary>
