@@ -343,7 +343,7 @@ namespace StrategyRunner
 
 
 		/// <summary>
-		/// Compares two <see cref="OrderInfo"/> objects.
+		/// Compares this order with an <see cref="OrderInfo"/> or another <see cref="PublisherOrder"/>.
 		/// </summary>
 		/// <param name="obj"></param>
 		/// <returns></returns>
@@ -351,9 +351,14 @@ namespace StrategyRunner
 		{
 			try
 			{
-				// The argument is cast to OrderInfo, not PublisherOrder; any other type throws, is
+				// A PublisherOrder is copied into an OrderInfo first; any other type throws, is
 				// logged, and the method reports 0 (equal).
-				OrderInfo objInfo = (OrderInfo) obj;
+				OrderInfo objInfo = obj as OrderInfo;
+				if ( objInfo == null )
+				{
+					objInfo = new OrderInfo();
+					( (PublisherOrder) obj ).CopyTo( objInfo );
+				}
 
 				// Full field-by-field comparison; the first differing field decides the order, and
 				// 0 means every compared field matched. Any exception also yields 0, so "equal"
