@@ -186,10 +186,9 @@ namespace StrategyRunner
 		{
 			try
 			{
-				// Field<int> and Field<bool> throw on a DBNull value; any such column aborts the
-				// rest of the constructor, and the error is only logged, leaving later fields and
-				// the lists unset.
-				Id = strategyRow.Field<int>("SystemId");
+				// Integer, boolean and date columns are read as nullable, so a DBNull value gives
+				// the default instead of aborting the rest of the constructor.
+				Id = strategyRow.Field<int?>("SystemId") ?? 0;
                 SystemId = Id;
 
 				Name = strategyRow.Field<string>("SystemName");
@@ -197,18 +196,18 @@ namespace StrategyRunner
 				FileName = strategyRow.Field<string>("SystemFile");
 				Profile = FileName;
 				Type = strategyRow.Field<string>("StrategyType");
-				Optimized = strategyRow.Field<bool>("Optimized");
-				MechanicalExits = strategyRow.Field<bool>("MechanicalExits");
-				CustNum = strategyRow.Field<int>("CustNum");
-				CustomerOwned = strategyRow.Field<bool>("CustomerOwned");
-				EvaluationPhase = strategyRow.Field<bool>("EvaluationPhase");
+				Optimized = strategyRow.Field<bool?>("Optimized") ?? false;
+				MechanicalExits = strategyRow.Field<bool?>("MechanicalExits") ?? false;
+				CustNum = strategyRow.Field<int?>("CustNum") ?? 0;
+				CustomerOwned = strategyRow.Field<bool?>("CustomerOwned") ?? false;
+				EvaluationPhase = strategyRow.Field<bool?>("EvaluationPhase") ?? false;
 				Direction = strategyRow.Field<string>("Direction");
 				Periodicity = strategyRow.Field<string>("Periodicity");
-				RunListId = strategyRow.Field<int>("RunListId");
-				DataStartDate = strategyRow.Field<DateTime>("DataStartDate");
-				LastOrderDate = strategyRow.Field<DateTime>("LastOrderDate");
-				LastPositionDate = strategyRow.Field<DateTime>("LastPositionDate");
-				LastPublished = strategyRow.Field<DateTime>("LastPublished");
+				RunListId = strategyRow.Field<int?>("RunListId") ?? 0;
+				DataStartDate = strategyRow.Field<DateTime?>("DataStartDate") ?? new DateTime(2000, 1, 1);
+				LastOrderDate = strategyRow.Field<DateTime?>("LastOrderDate") ?? default(DateTime);
+				LastPositionDate = strategyRow.Field<DateTime?>("LastPositionDate") ?? default(DateTime);
+				LastPublished = strategyRow.Field<DateTime?>("LastPublished") ?? default(DateTime);
 				RunStatus = strategyRow.Field<string>("PublishingStatus");
 				RunServer = strategyRow.Field<string>("RunServer");
 
