@@ -63,6 +63,28 @@ Public Class StrategyRunnerTests
         Assert.Equal("Long", moAPI.GetStrategy(nId).Direction)
     End Sub
 
+    ''' <summary>
+    ''' Upload with all the VBA code, as the program names the folder (AppPath & "\VBA"): the
+    ''' strategy's own scripts come from the folder of its file's name, also where the name it gets
+    ''' on the server differs.
+    ''' </summary>
+    <Fact>
+    Public Sub UploadOfAllTheCodeTakesTheScriptsOfTheStrategysFile()
+        Dim sStrategy As String = Path.Combine(moFolder.Dir, "Swing.ots")
+        Dim sProfile As String = Path.Combine(moFolder.Dir, "Stocks.otp")
+        File.WriteAllBytes(sStrategy, New Byte() {1, 2, 3})
+        File.WriteAllText(sProfile, "profile")
+        Directory.CreateDirectory(Path.Combine(moFolder.Dir, "VBA", "Strategies", "Swing"))
+        File.WriteAllText(Path.Combine(moFolder.Dir, "VBA", "Strategies", "Swing", "Rule.txt"), "rule")
+        moAPI.Initialize("trader", "secret", "VelmeVik", "11.0", 30, modCommDataFeed.enuDataMode.dmAuto, "")
+
+        Assert.True(moAPI.UploadStrategy(sStrategy, "Swing Daily", sProfile, moFolder.Dir & "\VBA", True, New String() {}, "<StrategyInfo Name=""Swing Daily"" Periodicity=""Daily"" Direction=""Long""/>") > 0)
+
+        Using oZip As New ZipFile(Path.Combine(moFolder.Dir, "StrategyRunner", "Temp", "Swing Daily.zip"))
+            Assert.Equal(New String() {"Strategies/Swing Daily.ots", "Profiles/Swing Daily.otp", "VBA/Strategies/Swing/Rule.txt"}, oZip.Cast(Of ZipEntry).Select(Function(o) o.Name).ToArray())
+        End Using
+    End Sub
+
     ''' <summary>The server's refusal of a login is a bad-credentials error.</summary>
     <Fact>
     Public Sub RefusedLoginIsABadCredentialsError()

@@ -1703,13 +1703,12 @@ namespace StrategyRunner
                         filesToZip.Add(MakeRelativePath(file, "\\VBA\\"), file);
                 }
 
-                // The Directory.Exists check uses strategyName, but the search uses the strategy
-                // file's name without extension. When the two differ, the check and the search
-                // look at different folders.
-                path = vbaPath + "\\Strategies\\" + strategyName;
+                // The Directory.Exists check and the search both use the strategy file's name
+                // without extension, so they always look at the same folder.
+                path = vbaPath + "\\Strategies\\" + System.IO.Path.GetFileNameWithoutExtension(strategyPath);
                 if (Directory.Exists(path))
                 {
-                    files = Directory.GetFiles(vbaPath + "\\Strategies\\" + System.IO.Path.GetFileNameWithoutExtension(strategyPath), "*.txt", System.IO.SearchOption.AllDirectories);
+                    files = Directory.GetFiles(path, "*.txt", System.IO.SearchOption.AllDirectories);
                     foreach (string file in files)
                         filesToZip.Add(MakeRelativePath(file, "\\VBA\\"), file);
                 }
@@ -1907,21 +1906,26 @@ namespace StrategyRunner
         /// </summary>
         private void TryReconnect()
         {
-            if (m_closing)
-                return;
+            lock (m_reconnectLock)
+            {
+                if (m_closing)
+                    return;
 
-            CloseProxy();
-            if (m_closing)
-                return;
+                CloseProxy();
+                if (m_closing)
+                    return;
 
-            ConnectInternal(false);
-            if (m_closing)
-                return;
+                ConnectInternal(false);
+                if (m_closing)
+                    return;
 
-            // This raises the connected event again on the UI thread, so subscribers learn that
-            // the link came back.
-            UserConnected();
+                // This raises the connected event again on the UI thread, so subscribers learn that
+                // the link came back.
+                UserConnected();
+            }
         }
+
+        private readonly object m_reconnectLock = new object();
 
         private void AbortConnection()
         {
