@@ -103,13 +103,14 @@ namespace TELDAREL
           return typeof(System.Single);
         case enuScanDataType.Double:
           return typeof(System.Double);
+        case enuScanDataType.Decimal:
+          return typeof(System.Decimal);
         case enuScanDataType.String:
           return typeof(System.String);
         case enuScanDataType.DateTime:
           return typeof(System.DateTime);
         default:
-          // Decimal, and any other value without a case here, throws, even though the reverse
-          // mapping below can produce Decimal.
+          // Any value without a case here throws.
           throw new System.ArgumentOutOfRangeException("ScanDataType not recognized: " + scanType);
       }
     }
