@@ -28,6 +28,7 @@ namespace TELDAREL
         private bool mbCompleted;
         private ReaderWriterLock moSyncLock;
         private AutoResetEvent moWaitHandle;
+        private ManualResetEvent moDoneHandle;
 
         #endregion
 
@@ -44,10 +45,10 @@ namespace TELDAREL
                 moSyncLock.AcquireWriterLock(LOCK_TIMEOUT);
                 try
                 {
-                    // AutoResetEvent lets only one waiter through per Set, so a second waiter on
-                    // AsyncWaitHandle after completion blocks until another signal, while
-                    // IsCompleted stays true.
+                    // AsyncWaitHandle exposes a ManualResetEvent, so once signalled every waiter,
+                    // including later ones, is let through while IsCompleted stays true.
                     this.moWaitHandle = new AutoResetEvent(false);
+                    this.moDoneHandle = new ManualResetEvent(false);
                     mbCompleted = false;
                 }
                 finally
@@ -82,7 +83,7 @@ namespace TELDAREL
                 moSyncLock.AcquireReaderLock(LOCK_TIMEOUT);
                 try
                 {
-                    return moWaitHandle;
+                    return moDoneHandle;
                 }
                 finally
                 {
@@ -134,6 +135,7 @@ namespace TELDAREL
                     // The flag is set before the handle is signalled, under the write lock, so a
                     // thread woken by the handle always reads IsCompleted as true.
                     moWaitHandle.Set();
+                    moDoneHandle.Set();
                 }
                 finally
                 {
