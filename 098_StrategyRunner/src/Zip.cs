@@ -50,11 +50,11 @@ public class Zip
 					oZipFile = new ZipFile(oFileStreamOut);
 					oZipEntryEnumerator = oZipFile.GetEnumerator();
 
-					do
+					while (oZipEntryEnumerator.MoveNext())
 					{
 						oZipEntry = (ZipEntry) oZipEntryEnumerator.Current;
 						oZipOutputStreamOut.PutNextEntry(oZipEntry);
-					} while (oZipEntryEnumerator.MoveNext());
+					}
 				}
 
 				// Zip the passed in file and then clean up
