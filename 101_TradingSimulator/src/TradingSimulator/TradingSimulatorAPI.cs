@@ -465,8 +465,11 @@ namespace TradingSimulator
             modMain.goMouse.Busy();
             try
             {
-                if (!IsConnected)
-                    Connect();
+                if (!IsConnected && !Connect())
+                {
+                    modMain.goMouse.Done();
+                    return false;
+                }
 
                 PrepareProfileForSimulation(profileFile, showStrategies, showTransform, showIndexes, showSymbols, showGroups, showAccount);
                 UploadTradingSessionData(profileFile);
@@ -510,8 +513,11 @@ namespace TradingSimulator
             modMain.goMouse.Busy();
             m_tradingSessionName = string.Empty;
 
-            if (!IsConnected)
-                Connect();
+            if (!IsConnected && !Connect())
+            {
+                modMain.goMouse.Done();
+                return false;
+            }
 
             try
             {
@@ -558,8 +564,8 @@ namespace TradingSimulator
         {
             try
             {
-                if (!IsConnected)
-                    Connect();
+                if (!IsConnected && !Connect())
+                    return;
 
                 try
                 {
@@ -589,8 +595,8 @@ namespace TradingSimulator
         {
             try
             {
-                if (!IsConnected)
-                    Connect();
+                if (!IsConnected && !Connect())
+                    return;
 
                 try
                 {
