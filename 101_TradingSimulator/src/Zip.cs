@@ -45,27 +45,44 @@ public class Zip
           throw new FileNotFoundException("The specified file " + sFileToZip + "could not be found. Zipping aborted.");
         }
 
-        // Without append the archive is truncated or created. With append it must already exist,
-        // or FileMode.Open throws.
-        fsOutZipFile = new FileStream(sZipFile, bAppend ? FileMode.Open : FileMode.Create);
+        // With append the existing archive is read into memory first, so it must already exist.
+        if (bAppend)
+        {
+          oZIPFile = new ZipFile(new MemoryStream(File.ReadAllBytes(sZipFile)));
+        }
+
+        // The archive is then truncated or created and rewritten from the start.
+        fsOutZipFile = new FileStream(sZipFile, bAppend ? FileMode.Truncate : FileMode.Create);
         oZipStream = new ZipOutputStream(fsOutZipFile);
         oZipStream.SetLevel(6);
 
         if (bAppend)                        //copy the entries from the original file.
         {
-          // The ZipFile reader and the ZipOutputStream share the same FileStream and therefore the
-          // same position.
-          oZIPFile = new ZipFile(fsOutZipFile);
+          // The ZipFile reader works on an in-memory copy, so it does not share a position with the
+          // ZipOutputStream.
           ZIPEntryEnum = oZIPFile.GetEnumerator();
 
           //loop through the entries.
-          do                                //get each entry from the original archive.
+          while (ZIPEntryEnum.MoveNext())   //get each entry from the original archive.
           {
-            // Current is read before the first MoveNext, so the first pass takes the enumerator's
-            // initial value.
-            oFileEntry = (ZipEntry)ZIPEntryEnum.Current;
+            ZipEntry oOldEntry = (ZipEntry)ZIPEntryEnum.Current;
+            oFileEntry = new ZipEntry(oOldEntry.Name);
+            oFileEntry.DateTime = oOldEntry.DateTime;
             oZipStream.PutNextEntry(oFileEntry);
-          } while (ZIPEntryEnum.MoveNext());
+            if (oOldEntry.IsFile)
+            {
+              using (Stream oEntryIn = oZIPFile.GetInputStream(oOldEntry))
+              {
+                byte[] acCopy = new byte[4096];
+                int nCopied;
+                while ((nCopied = oEntryIn.Read(acCopy, 0, acCopy.Length)) > 0)
+                {
+                  oZipStream.Write(acCopy, 0, nCopied);
+                }
+              }
+            }
+          }
+          oZIPFile.Close();
         }
         
 
