@@ -41,12 +41,12 @@ Public Class PluginLoaderTests
     ''' out: the loader takes them only under their licence, which nobody holds here.
     ''' </summary>
     <Theory>
-    <InlineData("36", "VTRisingStop110 VTPatternSystemsThree110 VTARMSupport110 VTCamPivot110 VTGuppyTwo110 VTTurtle110 VTTLBSystems110 VTTradeScope110 VTPatternSystemsFive110 VTOTUPatterns101110")>
-    <InlineData("37", "VTWelvovex110 VTVolumeSystem110 VTUltimateIndicatorSuite110 VTIchiCloud110 VTOptionSupport110 VTHurstCycleTrader110 VTCandlePatternSystems110 VTFulcrumSystem110 VTAdvancedCycleTrader110 VTProfitBands110")>
-    <InlineData("38", "VTRTX3110 VTGMMA110 VTMoneyZoneThree110 VTTLBSystemsThree110 VTT3110 VTTLBSystemsTwo110 VTNSP33110 TradabilityIndex110 VTGapTrader110 VTAdvancedCycleTraderTwo110 VTCTX1110")>
-    <InlineData("39", "VTSeasonalityModule110 VTVolumeSystemsTwo110 VTDynamicTarget110 VTDBox110 VTRSITLB110 VTIntrinsicTrend110 VTMoneyZone110 VTMoneyZoneTwo110 VTTopGunTraining110 VTWaveTraderTwo110 VTPatternSystemsTwo110 VTRTStocksStrategy110")>
-    <InlineData("40", "VTETFTrader110 VTRTM7110 VTPatternSystems110 VTXLS19110")>
-    Public Sub EachPartsPlugInsAreRegisteredUnderTheirNames(ByVal sIssue As String, ByVal sParts As String)
+    <InlineData("VTRisingStop110 VTPatternSystemsThree110 VTARMSupport110 VTCamPivot110 VTGuppyTwo110 VTTurtle110 VTTLBSystems110 VTTradeScope110 VTPatternSystemsFive110 VTOTUPatterns101110")>
+    <InlineData("VTWelvovex110 VTVolumeSystem110 VTUltimateIndicatorSuite110 VTIchiCloud110 VTOptionSupport110 VTHurstCycleTrader110 VTCandlePatternSystems110 VTFulcrumSystem110 VTAdvancedCycleTrader110 VTProfitBands110")>
+    <InlineData("VTRTX3110 VTGMMA110 VTMoneyZoneThree110 VTTLBSystemsThree110 VTT3110 VTTLBSystemsTwo110 VTNSP33110 TradabilityIndex110 VTGapTrader110 VTAdvancedCycleTraderTwo110 VTCTX1110")>
+    <InlineData("VTSeasonalityModule110 VTVolumeSystemsTwo110 VTDynamicTarget110 VTDBox110 VTRSITLB110 VTIntrinsicTrend110 VTMoneyZone110 VTMoneyZoneTwo110 VTTopGunTraining110 VTWaveTraderTwo110 VTPatternSystemsTwo110 VTRTStocksStrategy110")>
+    <InlineData("VTETFTrader110 VTRTM7110 VTPatternSystems110 VTXLS19110")>
+    Public Sub EachPartsPlugInsAreRegisteredUnderTheirNames(ByVal sParts As String)
         Dim aoKinds As New List(Of Tuple(Of Type, SortedList)) From {
             Tuple.Create(GetType(CIndicatorBase), modSDK.gcolAllIndicators),
             Tuple.Create(GetType(CStopBase), modSDK.gcolAllStops),
@@ -58,7 +58,7 @@ Public Class PluginLoaderTests
                 Assert.True(modTypeLibUtils.GetObjectsByBaseTypeNET(Path.Combine(msDir, "Plugins", sPart & ".nsl.dll"), oKind.Item1, asProgIDs, nCount), sPart)
                 For i As Integer = 0 To nCount - 1
                     Dim bLicensed As Boolean = Not (sPart = "VTMoneyZoneTwo110" AndAlso oKind.Item1 Is GetType(CIndicatorBase))
-                    Assert.True(bLicensed = oKind.Item2.ContainsValue(asProgIDs(i)), "issue " & sIssue & ": " & asProgIDs(i) & vbLf & ErrorLog())
+                    Assert.True(bLicensed = oKind.Item2.ContainsValue(asProgIDs(i)), sPart & ": " & asProgIDs(i) & vbLf & ErrorLog())
                 Next
                 nPlugins += nCount
             Next
@@ -77,7 +77,7 @@ Public Class PluginLoaderTests
         Next
     End Sub
 
-#Region "Issue 36"
+#Region "ARM support, Rising Stop and TradeScope"
 
     ''' <summary>
     ''' 012's R2V Ratio (052's R2V), 3 periods: the range of the last 3 bars over their mean bar
@@ -163,7 +163,7 @@ Public Class PluginLoaderTests
 
 #End Region
 
-#Region "Issue 37"
+#Region "Ichimoku"
 
     ''' <summary>Highs and lows for 041's Ichimoku lines; opens and closes midway.</summary>
     Private Shared Function IchimokuBars() As CMadeSeries
@@ -225,7 +225,7 @@ Public Class PluginLoaderTests
 
 #End Region
 
-#Region "Issue 38"
+#Region "Gaps"
 
     ''' <summary>Daily bars from Monday 3 June 2024: gaps of 2, -1, 0, 1.5 and -0.1.</summary>
     Private Shared Function GapBars() As CMadeSeries
@@ -271,7 +271,7 @@ Public Class PluginLoaderTests
 
 #End Region
 
-#Region "Issue 39"
+#Region "Money Zone and Darvas box"
 
     ''' <summary>
     ''' Money Zone 1 offers none of Money Zone 2's indicators under its own name: they are listed
@@ -328,7 +328,7 @@ Public Class PluginLoaderTests
 
 #End Region
 
-#Region "Issue 40"
+#Region "ETF trader"
 
     ''' <summary>Six bars at 100, then a drop to 95, 94.5 and a rise to 97, 98.5.</summary>
     Private Shared Function DropBars() As CMadeSeries
