@@ -40,7 +40,7 @@ public class Zip
 
 				// Append opens an existing zip and requires the file to exist. Create truncates
 				// any existing zip.
-				oFileStreamOut = new System.IO.FileStream(sZipFile, (FileMode) (bAppend? FileMode.Open : FileMode.Create));
+				oFileStreamOut = new System.IO.FileStream(sZipFile, bAppend? FileMode.Open : FileMode.Create);
 
 				oZipOutputStreamOut = new ZipOutputStream(oFileStreamOut);
 				oZipOutputStreamOut.SetLevel(6);

@@ -97,7 +97,7 @@ namespace StrategyRunner
         cnt = stream.Read(buffer, 0, readSize);
       }
       // save the hex values out as a number
-      return String.Format("{0:x2}", (object)result);
+      return String.Format("{0:x2}", result);
 
     }
     /// <summary>
