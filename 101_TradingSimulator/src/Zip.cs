@@ -73,12 +73,7 @@ public class Zip
             {
               using (Stream oEntryIn = oZIPFile.GetInputStream(oOldEntry))
               {
-                byte[] acCopy = new byte[4096];
-                int nCopied;
-                while ((nCopied = oEntryIn.Read(acCopy, 0, acCopy.Length)) > 0)
-                {
-                  oZipStream.Write(acCopy, 0, nCopied);
-                }
+                oEntryIn.CopyTo(oZipStream);
               }
             }
           }
