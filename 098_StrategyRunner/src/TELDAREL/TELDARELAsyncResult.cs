@@ -27,8 +27,7 @@ namespace TELDAREL
         private AsyncCallback moCallback;
         private bool mbCompleted;
         private ReaderWriterLock moSyncLock;
-        private AutoResetEvent moWaitHandle;
-        private ManualResetEvent moDoneHandle;
+        private ManualResetEvent moWaitHandle;
 
         #endregion
 
@@ -45,10 +44,9 @@ namespace TELDAREL
                 moSyncLock.AcquireWriterLock(LOCK_TIMEOUT);
                 try
                 {
-                    // AsyncWaitHandle exposes a ManualResetEvent, so once signalled every waiter,
+                    // The handle is a ManualResetEvent, so once signalled every waiter,
                     // including later ones, is let through while IsCompleted stays true.
-                    this.moWaitHandle = new AutoResetEvent(false);
-                    this.moDoneHandle = new ManualResetEvent(false);
+                    this.moWaitHandle = new ManualResetEvent(false);
                     mbCompleted = false;
                 }
                 finally
@@ -83,7 +81,7 @@ namespace TELDAREL
                 moSyncLock.AcquireReaderLock(LOCK_TIMEOUT);
                 try
                 {
-                    return moDoneHandle;
+                    return moWaitHandle;
                 }
                 finally
                 {
@@ -135,7 +133,6 @@ namespace TELDAREL
                     // The flag is set before the handle is signalled, under the write lock, so a
                     // thread woken by the handle always reads IsCompleted as true.
                     moWaitHandle.Set();
-                    moDoneHandle.Set();
                 }
                 finally
                 {
