@@ -1925,8 +1925,6 @@ namespace StrategyRunner
             }
         }
 
-        private readonly object m_reconnectLock = new object();
-
         private void AbortConnection()
         {
             try
@@ -2456,6 +2454,8 @@ namespace StrategyRunner
         private bool mbChannelClosed = false;
 
         private bool m_closing = false;
+
+        private readonly object m_reconnectLock = new object();
 
 
         private void KeepAliveThread(object oState)
