@@ -1327,7 +1327,7 @@ Friend Class CBaronizer
                 CheckArguments(oInfo, oCode, CType(oExpr, CStatementCall).TopExpressions(0), Nothing, bInForLoop, bRecurseStatements)
 
             ElseIf TypeOf oExpr Is CStatementReturn Then
-                CheckArguments(oInfo, oCode, CType(oExpr, CStatementCall).TopExpressions(0), oInfo.oReturnType, bInForLoop, bRecurseStatements)
+                CheckArguments(oInfo, oCode, CType(oExpr, CStatementReturn).ReturnExpression, oInfo.oReturnType, bInForLoop, bRecurseStatements)
 
             End If
 
