@@ -35,12 +35,30 @@ Friend Class CExprArrayIndexer
         Dim sIndex As String = moIndexer.GenerateCode
         ' Operator nodes wrap themselves in parentheses, so an index "(i + 1)" is stripped to "i +
         ' 1" to avoid "arr((i + 1))". The loop repeats, so "((x))" becomes "x".
-        While sIndex.Length >= 2 AndAlso sIndex.StartsWith("(") AndAlso sIndex.EndsWith(")")
+        While sIndex.Length >= 2 AndAlso sIndex.StartsWith("(") AndAlso sIndex.EndsWith(")") AndAlso IsWrappedInParens(sIndex)
             sIndex = sIndex.Substring(1, sIndex.Length - 2)
             sIndex = sIndex.Trim
         End While
 
         Return moExpr.GenerateCode & "(" & sIndex & ")"
+    End Function
+
+    Private Shared Function IsWrappedInParens(ByVal s As String) As Boolean
+        Dim nDepth As Integer = 0
+        Dim bInString As Boolean = False
+        For i As Integer = 0 To s.Length - 1
+            If s.Chars(i) = """"c Then
+                bInString = Not bInString
+            ElseIf Not bInString Then
+                If s.Chars(i) = "("c Then
+                    nDepth += 1
+                ElseIf s.Chars(i) = ")"c Then
+                    nDepth -= 1
+                    If nDepth = 0 AndAlso i < s.Length - 1 Then Return False
+                End If
+            End If
+        Next
+        Return nDepth = 0
     End Function
 
     Public Overrides Function ToString() As String
