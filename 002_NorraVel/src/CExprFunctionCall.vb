@@ -49,13 +49,15 @@ Friend Class CExprFunctionCall
     End Function
 
     Public Overrides Function Clone() As CExprBase
-        ' Arguments are cloned one by one, and the copy goes through the constructor's name check
-        ' again.
+        ' Arguments are cloned one by one, and the name is copied as is, like the FunctionName
+        ' setter does.
         Dim aoExpr(maoExpr.Length - 1) As CExprBase
         For i As Integer = 0 To maoExpr.Length - 1
             aoExpr(i) = maoExpr(i).Clone
         Next
-        Dim oExpr As CExprBase = New CExprFunctionCall(msFunctionName, aoExpr)
+        Dim oCopy As New CExprFunctionCall("", aoExpr)
+        oCopy.msFunctionName = msFunctionName
+        Dim oExpr As CExprBase = oCopy
         InternalClone(oExpr)
         Return oExpr
     End Function
