@@ -211,6 +211,7 @@ Partial Public Class CAnalyze
                         sHighestRank = "5"
                         sRank = ""
                         sSortCode = ""
+                        nColor = 5
                     End If
 
                     sSetupData = sSetupData & oColumn.Ordinal & "/" & goEasySetupManager.CodeTimeframe(oPeriod.Periodicity, oPeriod.Compression) & "/" & sHighestRank & "/" & sRank & "/" & sSortCode & ":"
@@ -438,14 +439,13 @@ Partial Public Class CAnalyze
             End If
 
             If groupStats.lGSig <> 0 And nNumRecs > 0 Then
-                ' At most one group signal is recorded, placed on the last bar. CShort throws
-                ' OverflowException if nNumRecs exceeds 32768.
+                ' At most one group signal is recorded, placed on the last bar.
                 ReDim alGSig(0 To 0)
                 ReDim anBars(0 To 0)
                 ReDim anPoints(0 To nNumRecs - 1)
 
                 alGSig(0) = groupStats.lGSig
-                anBars(0) = CShort(nNumRecs - 1)
+                anBars(0) = nNumRecs - 1
                 anPoints(nNumRecs - 1) = 0
 
                 nNumGroupSigs = 1
