@@ -228,6 +228,8 @@ Partial Public Class CAnalyze
 
         If goAnalyzeServer.Analyze = False Or goAnalyzeServer.AnalyzeDisabled Then Exit Sub
 
+        Dim oDP As VTVotingEngine110.CDP = Nothing
+
         Try
             goAnalyzeServer.Busy = True
 
@@ -235,7 +237,6 @@ Partial Public Class CAnalyze
             'Get the min DP
             '************************************************************************
 
-            Dim oDP As VTVotingEngine110.CDP
 
             Dim oBaseDP As VTVotingEngine110.CDP
 
@@ -261,9 +262,8 @@ Partial Public Class CAnalyze
                 NotifyClientsPC(nPeriodicity, nCompression)
             End If
 
-            oDP.Dispose()
-
         Finally
+            If oDP IsNot Nothing Then oDP.Dispose()
             If goAnalyzeServer IsNot Nothing Then goAnalyzeServer.Busy = False
         End Try
     End Sub
