@@ -536,12 +536,13 @@ Partial Public Class CAnalyze
                 matPCS(nPCRecord).colDynamicTrendData.Add("ProfitView", oDynamicTrendData)
             End If
 
-            ' The flag reflects only this call. For example, setting "A" marks the entry dirty,
-            ' and setting "A" again clears it, even if no one has read the first change. The
-            ' return value is that flag, so True means the data changed.
-            oDynamicTrendData.Dirty = (oDynamicTrendData.Data <> sTrendData)
+            ' The flag stays set until it is cleared through DirtyDynamicTrend. For example,
+            ' setting "A" marks the entry dirty, and setting "A" again leaves it dirty. The
+            ' return value reflects only this call, so True means the data changed.
+            Dim bChanged As Boolean = (oDynamicTrendData.Data <> sTrendData)
+            oDynamicTrendData.Dirty = oDynamicTrendData.Dirty OrElse bChanged
             oDynamicTrendData.Data = sTrendData
-            Return oDynamicTrendData.Dirty
+            Return bChanged
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
