@@ -871,7 +871,7 @@ Partial Public Class CAnalyzeServer
 
                 moVoteLock.AcquireWriterLock(TIMEOUT)
                 Try
-                    bWaiting = (msKeyCurrentAnalysis = CProcessUtils.Key(tVote.sSymbol, tVote.sCountry, tVote.sExchange, tVote.nSymbolType))
+                    bWaiting = bExcuteOnNewThreadIfNecessary AndAlso (msKeyCurrentAnalysis = CProcessUtils.Key(sSymbol, sCountry, sExchange, nSymbolType))
                 Finally
                     moVoteLock.ReleaseWriterLock()
                 End Try
