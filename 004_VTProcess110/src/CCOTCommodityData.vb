@@ -36,9 +36,10 @@ Public Class CCOTCommodityData
     Public Shared Function CreateCOTCommodityData(ByVal oConn As VelnoMex.CADOConnection, ByVal sCommodity As String) As CCOTCommodityData
         Dim sNativeInfo As String = String.Empty
         
+        Dim oRead As OleDbDataReader = Nothing
+        
         Try
             Dim oCmdLoad As CCOTCommodityData = Nothing
-            Dim oRead As OleDbDataReader
             Dim sSQL As String
             
             ' Doubling each double quote keeps any quote inside sCommodity part of the string
@@ -71,15 +72,18 @@ Public Class CCOTCommodityData
             CreateCOTCommodityData = oCmdLoad
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oRead IsNot Nothing AndAlso oRead.IsClosed = False Then oRead.Close()
         End Try
     End Function
     
     Public Sub LoadData(ByVal oConn As VelnoMex.CADOConnection)
         Dim sNativeInfo As String = String.Empty
         
+        Dim oRead As OleDbDataReader = Nothing
+        
         Try
             Dim nSize As Integer
-            Dim oRead As OleDbDataReader
             Dim sSQL As String
             
             ' Each commodity's rows live in a table named by its symbol. The name is not
@@ -127,6 +131,8 @@ Public Class CCOTCommodityData
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oRead IsNot Nothing AndAlso oRead.IsClosed = False Then oRead.Close()
         End Try
     End Sub
     
