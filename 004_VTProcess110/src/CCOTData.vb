@@ -47,7 +47,7 @@ Public Class CCOTData
         Try
             ' With mbLeaveDBOpen False, the connection is already closed after every Add or
             ' Reload, so only the kept-open case needs closing here.
-            If mbLeaveDBOpen = True Then
+            If mbLeaveDBOpen = True AndAlso moCOTConn IsNot Nothing Then
                 moCOTConn.Close()
             End If
 
@@ -83,6 +83,10 @@ Public Class CCOTData
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If mbLeaveDBOpen = False AndAlso moCOTConn.State <> ConnectionState.Closed Then
+                moCOTConn.Close()
+            End If
         End Try
     End Sub
     
@@ -189,6 +193,10 @@ Public Class CCOTData
             Add = IndexOf(sCommodity)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If mbLeaveDBOpen = False AndAlso moCOTConn.State <> ConnectionState.Closed Then
+                moCOTConn.Close()
+            End If
         End Try
     End Function
     
