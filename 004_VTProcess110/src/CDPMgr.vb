@@ -49,12 +49,9 @@ Public Class CDPMgr
 
         oDP = GetDP(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, nPeriodicity, nCompression, bUselDP, False, oOtData)
 
-        ' Passes the data object out as IOTRTData. Nothing stays Nothing.
-        If oOtData Is Nothing Then
-            oData = Nothing
-        Else
-            oData = oOtData
-        End If
+        ' GetDP returns a copy and has already released its data reference, so no reference is
+        ' passed out for the caller to free again.
+        oData = Nothing
 
         Return oDP
     End Function
@@ -262,9 +259,12 @@ Public Class CDPMgr
         ' Calls from other threads run again, synchronously, on the interface thread through the
         ' delegate built in New, and that run's result is returned.
         If gfrmThreadSynch.InvokeRequired Then
-            oReturnVal = gfrmThreadSynch.Invoke(mdelGetDP, sSymbol, sCountry, sExchange, nSymbolType, _
+            Dim aoArgs As Object() = New Object() {sSymbol, sCountry, sExchange, nSymbolType, _
                                                 tDPSymbol, nPeriodicity, nCompression, bUselDP, bKeepReference, _
-                                                oData)
+                                                oData}
+            oReturnVal = gfrmThreadSynch.Invoke(mdelGetDP, aoArgs)
+            tDPSymbol = DirectCast(aoArgs(4), ZenveLor.tSymbol)
+            oData = CType(aoArgs(9), CRTData)
             If oReturnVal Is Nothing Then
                 Return Nothing
             Else
@@ -373,7 +373,7 @@ NewInstance:
         ' engine gets a DP that no longer depends on that reference.
         If Not bKeepReference Then
             'Return a copy, so that the scan engine can set properties without influencing the market data objects.
-            oDP = oData.DPObject(nPeriodicity, nCompression).Copy()
+            If Not oDP Is Nothing Then oDP = oDP.Copy()
             goDataServer.FreeReferenceEx(oData, True, Nothing, Nothing)
         Else
 

@@ -8,8 +8,8 @@ Public Interface IOTDPMgr
     Function GetDPExEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean, ByVal bKeepReference As Boolean) As IOTDP
 
     ''' <summary>
-    ''' The IOTRTData comes back ByRef alongside the returned IOTDP. Pass that same object to
-    ''' FreeDataReference to release it.
+    ''' The returned IOTDP is a copy. An IOTRTData that comes back ByRef alongside it is a
+    ''' reference to pass to FreeDataReference; Nothing comes back when none is held.
     ''' </summary>
     Function GetDataReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef tDPSymbol As tSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bUselDP As Boolean, ByRef oRTData As IOTRTData) As IOTDP
     Sub FreeDataReference(ByVal oRTData As IOTRTData)
