@@ -373,7 +373,7 @@ Partial Public Class CDataServer
         Dim sProcess As String = String.Empty
         Try
             mbPaused = moPaused.Pop()
-            moRTProvider.Paused = mbPaused
+            moRTProvider.Paused = mbPaused Or mbPauseUIDetector
             If moUI IsNot Nothing Then
                 moUI.EnableAnimation(Not Paused)
             End If
@@ -568,7 +568,7 @@ Partial Public Class CDataServer
             ' duplicate key.
             If moPCS.ContainsKey(oPeriod.Key()) Then
                 oPC = moPCS(oPeriod.Key())
-                oPC.MinRecs = CInt(IIf(oPeriod.MinRecs > 0, oPeriod.MinRecs, oPeriod.MinRecs))
+                oPC.MinRecs = CInt(IIf(oPeriod.MinRecs > 0, oPeriod.MinRecs, oPC.MinRecs))
             Else
                 oPC = New CPeriod(oPeriod)
                 ' A new period with MinRecs of 0 or less gets 350.
@@ -761,7 +761,7 @@ Partial Public Class CDataServer
             Dim oData As CRTData
             Dim oLoadSave As INSLoadSave = goOTProcessCallback.GetLoadSave("Dalriza", "")
             If oLoadSave IsNot Nothing Then
-                oLoadSave.DeleteSymbol(sSymbol, sCountry, sExchange, nSymbolType, "", goProfile.ProfileMode, nPeriodicity, nCompression, bRefresh)
+                oLoadSave.DeleteSymbol(sSymbol, sCountry, sExchange, nSymbolType, "", nProfileMode, nPeriodicity, nCompression, bRefresh)
             End If
             Dim sKey As String = CProcessUtils.Key(sSymbol, sCountry, sExchange, nSymbolType)
             If mcolRTData.ContainsKey(sKey) Then
@@ -908,7 +908,9 @@ Partial Public Class CDataServer
                 Exit Do
             End If
             If Not mbConnected And Timer - dStart > nTimeout Then
-                moUI.Log("RTDatafeed: Connect timeout: LoginStatus=" & CStr(mnLoginStatus))
+                If moUI IsNot Nothing Then
+                    moUI.Log("RTDatafeed: Connect timeout: LoginStatus=" & CStr(mnLoginStatus))
+                End If
                 mnLoginStatus = enuErrorCode.enuErrorConnectTimeout
                 Exit Do
             End If
@@ -1353,7 +1355,7 @@ Partial Public Class CDataServer
     Public Function GetDataReference(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType, oNotify As IOTDataNotify, oNotifyTicks As IOTDataNotifyTicks) As IOTRTData Implements IDataServer.GetDataReference
         Dim sProcess As String = String.Empty
         Try
-            Return GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, Nothing)
+            Return GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sProcess)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcess, False)
         End Try
@@ -1418,6 +1420,8 @@ Partial Public Class CDataServer
                 oData.AddSymbolToPairTrader(sSym2, tSymbolOut.sCountry, tSymbolOut.sExchange, tSymbolOut.nSymbolType, fWeight2)
                 ' Set only after both legs resolve. From here on, OpenHandle skips this object.
                 oData.PairTrader = True
+            Else
+                rs.Close()
             End If
         End If
     End Sub
@@ -2149,7 +2153,7 @@ Partial Public Class CDataServer
         Dim sProcess As String = String.Empty
         Try
             Dim i As Integer
-            Dim colPeriods As New SortedList(Of String, CPeriod)
+            Dim colPeriods As New SortedList(Of String, CPeriod)(New CNumericKeyComparer())
             Dim alPeriods As ArrayList = SortPeriodByTime(oTp)
             For i = 0 To alPeriods.Count - 1
                 colPeriods.Add(CStr(i), CType(alPeriods(i), CPeriod))
@@ -2160,6 +2164,13 @@ Partial Public Class CDataServer
         End Try
         Return Nothing
     End Function
+
+    Private Class CNumericKeyComparer
+        Implements IComparer(Of String)
+        Public Function Compare(x As String, y As String) As Integer Implements IComparer(Of String).Compare
+            Return CInt(x).CompareTo(CInt(y))
+        End Function
+    End Class
 
     ''' <summary>
     ''' Orders the registered periods roughly by bar length. Intraday and 1-day periods stay in
@@ -2441,18 +2452,19 @@ Partial Public Class CDataServer
             End If
             mbEMailSending = True
             Try
-                Dim oClient As New Net.Mail.SmtpClient()
-                ' Credentials are set only when a user name is given. Otherwise the default
-                ' credentials are used.
-                If sUser <> String.Empty Then
-                    oClient.UseDefaultCredentials = False
-                    oClient.EnableSsl = bEnableSSL
-                    oClient.Credentials = New Net.NetworkCredential(sUser, sPassword)
-                Else
-                    oClient.UseDefaultCredentials = True
-                End If
-                oClient.Host = sHost
-                oClient.Send(sFrom, sTo, sSubject, sBody)
+                Using oClient As New Net.Mail.SmtpClient()
+                    ' Credentials are set only when a user name is given. Otherwise the default
+                    ' credentials are used.
+                    If sUser <> String.Empty Then
+                        oClient.UseDefaultCredentials = False
+                        oClient.EnableSsl = bEnableSSL
+                        oClient.Credentials = New Net.NetworkCredential(sUser, sPassword)
+                    Else
+                        oClient.UseDefaultCredentials = True
+                    End If
+                    oClient.Host = sHost
+                    oClient.Send(sFrom, sTo, sSubject, sBody)
+                End Using
             Finally
                 ' Cleared in Finally so a failed send does not block later ones.
                 mbEMailSending = False

@@ -8,6 +8,16 @@ Imports VTProcess110
 Public Class DataServerTests
 
     <Fact>
+    Public Sub TimeframeRegisteredAgainKeepsItsBarCount()
+        ' As the start loads them (CVTLaunch.LoadTimeframes): the daily timeframe, then the
+        ' profile's, among them the daily one again, each without a bar count of its own.
+        NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+        modMain.goDataServer.AddPCToLoad(New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False)
+
+        Assert.Equal(350, modMain.goDataServer.Periodicities(New CPeriod(enuPeriodicity.enuPeriodDaily, 1).Key()).MinRecs)
+    End Sub
+
+    <Fact>
     Public Sub ReportsDataReferenceLeavesTheFocusListsSymbolLoaded()
         NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
         goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make()
