@@ -537,7 +537,7 @@ Public Class CGeometry
                 nRadius = .nRadiusOld + ((CInt(.nRadius) - .nRadiusOld) * CSng(nStep / nNumSteps))
                 nBodyColor = .nBodyColorOld + ((CInt(.nBodyColor) - .nBodyColorOld) * CSng(nStep / nNumSteps))
                 nRoofColor = .nRoofColorOld + ((CInt(.nRoofColor) - .nRoofColorOld) * CSng(nStep / nNumSteps))
-                bDataLoaded = mbDataLoaded
+                bDataLoaded = .bDataLoaded
             End With
 
             'geometry changes are different if within the steps
