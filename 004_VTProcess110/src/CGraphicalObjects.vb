@@ -43,8 +43,8 @@ Public Class CGraphicalObjects
     End Sub
 
     ''' <summary>
-    ''' This only drops references. Cached blobs are not written here; rows are written by SaveGO
-    ''' calls from the graph methods and Unsubscribe.
+    ''' This closes the table and drops references. Cached blobs are not written here; rows are
+    ''' written by SaveGO calls from the graph methods and Unsubscribe.
     ''' </summary>
     Public Sub Terminate()
         Dim sNativeExceptionInfo As String = String.Empty
@@ -52,6 +52,7 @@ Public Class CGraphicalObjects
         Try
             mcolGraphNotify = Nothing
             mcolGraphs = Nothing
+            If mrsGO IsNot Nothing Then mrsGO.Close()
             mrsGO = Nothing
             mdbGO = Nothing
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
