@@ -361,8 +361,8 @@ ErrorPoint:
 
         '  Get the first len(sVal) bytes of the Sting and move as bytes
         'into the supplied ayBytes Array at the nByte Offset
-        If Len(sVal) > UBound(abyVal) + 1 Then
-            sVal = Mid(sVal, 1, UBound(abyVal) - 1)
+        If Len(sVal) > 32 Then
+            sVal = Mid(sVal, 1, 32)
         End If
         For i = 1 To Len(sVal)
             abyVal(nOffset + i - 1) = Asc(Mid(sVal, i, 1))
