@@ -195,9 +195,9 @@ Public Class CProcessGlobals
         End Get
         Set(value As CSymbol)
             ' The symbol held before is disposed before the new one is stored, including when
-            ' Nothing is assigned. Assigning the instance already held disposes it and then stores
-            ' the disposed object.
-            If (Not modMain.goDataSymbolObject Is Nothing) Then modMain.goDataSymbolObject.Dispose()
+            ' Nothing is assigned. Assigning the instance already held keeps it without disposing
+            ' it.
+            If (Not modMain.goDataSymbolObject Is Nothing) AndAlso (Not modMain.goDataSymbolObject Is value) Then modMain.goDataSymbolObject.Dispose()
             modMain.goDataSymbolObject = value
         End Set
     End Property
