@@ -266,7 +266,8 @@ Partial Public Class CRTData
         Dim j As Integer, k As Integer
         Dim nStartIndex As Integer, nEndIndex As Integer
 
-        ' If no bar is on or before dEndDate, nEndIndex stays 0.
+        ' If no bar is on or before dEndDate, nEndIndex stays -1 and no bar is kept.
+        nEndIndex = -1
         For i = (lNumRec - 1) To 0 Step -1
             If adDate(i) <= dEndDate Then
                 nEndIndex = i
