@@ -36,8 +36,8 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             Dim nWalkCount As Integer
             Dim nInCount As Integer
 
-            ' Capacity is nNumRec plus 50 slots for filled-in dates; walked dates beyond that do
-            ' not fit.
+            ' Capacity starts at nNumRec plus 50 slots for filled-in dates and grows as more
+            ' dates are walked.
             ReDim sng1(nNumRec - 1 + 50)
             ReDim sng2(nNumRec - 1 + 50)
             ReDim sng3(nNumRec - 1 + 50)
@@ -51,6 +51,16 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
                 ' The walk stops when the input bars run out, even if dEndDate has not been
                 ' reached, so no filler bars follow the last input bar.
                 If nInCount >= oDp.NumRec Then Exit Do
+                If nWalkCount > UBound(sng1) Then
+                    ReDim Preserve sng1(nWalkCount * 2)
+                    ReDim Preserve sng2(nWalkCount * 2)
+                    ReDim Preserve sng3(nWalkCount * 2)
+                    ReDim Preserve sng4(nWalkCount * 2)
+                    ReDim Preserve oDates(nWalkCount * 2)
+                    ReDim Preserve vl1(nWalkCount * 2)
+                    ReDim Preserve vl2(nWalkCount * 2)
+                    ReDim Preserve nTBO(nWalkCount * 2)
+                End If
                 oDates(nWalkCount) = dWalkDate
                 sng1(nWalkCount) = oDp.Close(nInCount)
                 ' An input bar dated before the walk date is consumed and written at the walk date
@@ -170,6 +180,7 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
             ' With no row, SettingsLoaded stays False, so every later call queries again.
             If oRec.EOF Then
                 oRec.Close()       'Will use the firm wide defaults set in the spreads manager
+                oRec = Nothing
                 Exit Sub
             End If
 
@@ -214,6 +225,9 @@ Partial Public Class CRTData : Implements IOTRTData : Implements IOTDataNotify
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
+        Finally
+            If oRec IsNot Nothing Then oRec.Close()
+            If oQdf IsNot Nothing Then oQdf.Close()
         End Try
 
     End Sub
