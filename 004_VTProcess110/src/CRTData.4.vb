@@ -377,6 +377,7 @@ Partial Public Class CRTData ' do not change GUID, as it impacts VTGateway itf f
         Try
 
             nIndex = GetPCIndex(nPeriodicity, nCompression)
+            If nIndex < 0 Then Exit Sub
             RequestIntradayDataByIndex(nIndex)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExcInfo)
