@@ -203,7 +203,7 @@ Partial Public Class CRTData
 
     Private Sub SetProfitData(oDP As CDP, oSymbol As INSSymbol)
         Dim bDisposeSymbol As Boolean
-        Dim oDPMgr As IOTDPMgr
+        Dim oDPMgr As IOTDPMgr = New CDPMgr
 
         If oSymbol Is Nothing Then
             oSymbol = oDPMgr.GetSymbolObject(oDP)
