@@ -383,10 +383,12 @@ Partial Public Class CRTData
     ' Non-spread DPs are left untouched.
     If oDpD.SymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse oDpD.SymbolType = enuSymbolType.enuSymbolTypeFutureSpread Then
       oDP1 = oDpD.PairDP1
+      If oDP1 Is Nothing Then Exit Sub
       oRT = goDataServer.GetReference(oDP1.Symbol, oDP1.Country, oDP1.Exchange, oDP1.SymbolType, Nothing)
       oDPW1 = oRT.DPObject(oDPW.Periodicity, oDPW.Compression)
       goDataServer.FreeReference(oRT, Nothing)
       oDP2 = oDpD.PairDP2
+      If oDP2 Is Nothing Then Exit Sub
       oRT = goDataServer.GetReference(oDP2.Symbol, oDP2.Country, oDP2.Exchange, oDP2.SymbolType, Nothing)
       oDPW2 = oRT.DPObject(oDPW.Periodicity, oDPW.Compression)
       goDataServer.FreeReference(oRT, Nothing)
@@ -497,6 +499,9 @@ Partial Public Class CRTData
     bDataDelayed = False
     nDailyStartPCRec = 0    'This is the index of the bar we are currently updating based upon new daily bars
     For nRecnum = nDailyStartPCRec To mnPCCount - 1
+      nNewBars = 0
+      bNewPriorBar = False
+      bNewFormingBar = False
       With maryPCS(nRecnum)
         If (Not .oPeriod.TimeBased) AndAlso .oPeriod.BasePeriodicity <> enuPeriodicity.enuPeriodInvalid Then
           Dim nBaseRecord As Integer = PCRecordIndex(.oPeriod.BasePeriodicity, .oPeriod.BaseCompression)
