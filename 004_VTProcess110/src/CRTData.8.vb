@@ -299,7 +299,8 @@ Partial Public Class CRTData
                 ' Bump high/low if needed
                 If (nFieldsMask And 2) <> 0 Then
                     If mfFieldHigh > sngHigh Then sngHigh = mfFieldHigh
-                Else
+                End If
+                If (nFieldsMask And 4) <> 0 Then
                     If mfFieldLow < sngLow Then sngLow = mfFieldLow
                 End If
             End If
@@ -417,6 +418,8 @@ Partial Public Class CRTData
                 For lPC = 0 To mnPCCount - 1
                     LoadDataByIndex(lPC, False, True)
                 Next
+
+                bNeedNotify = DataLoadDone
 
                 ' Reduce any intraday bars that were not compressed during the rollover
                 If goWorld IsNot Nothing AndAlso goWorld.ProfileMode = enuProfileMode.enuInvalid Then
