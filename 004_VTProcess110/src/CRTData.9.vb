@@ -56,7 +56,7 @@ Implements ZenveLor.IOTDataNotify
             
             ' At least two records are needed because several fields below read the previous
             ' record at nRecNum - 1.
-            If nRecNum < 2 Then
+            If nRecNum < 1 Then
                 GetRTStatisticEx = ""
                 Exit Function
             End If
