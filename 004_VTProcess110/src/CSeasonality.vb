@@ -58,6 +58,8 @@ Public Class CSeasonality
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrString, False)
+        Finally
+            If mbLeaveDBOpen = False AndAlso moSeasonalityConn IsNot Nothing AndAlso moSeasonalityConn.State <> ConnectionState.Closed Then moSeasonalityConn.Close()
         End Try
     End Sub
 
@@ -96,6 +98,8 @@ Public Class CSeasonality
             Return IndexOf(sCommodity)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrString, False)
+        Finally
+            If mbLeaveDBOpen = False AndAlso moSeasonalityConn IsNot Nothing AndAlso moSeasonalityConn.State <> ConnectionState.Closed Then moSeasonalityConn.Close()
         End Try
     End Function
 
