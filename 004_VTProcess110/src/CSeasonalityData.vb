@@ -72,6 +72,7 @@ Public Class CSeasonalityData
             sSQL = "SELECT Seasonality.* FROM Seasonality " & _
                    "WHERE (((Seasonality.Symbol)=""" & Replace(Commodity, """", """""") & """));"
             oData = oConn.GetDataReader(sSQL)
+            Try
 
             ' 259 - 10 gives 249 values, read from columns Rec1 to Rec249.
             mnRecs = 259 - 10
@@ -84,7 +85,9 @@ Public Class CSeasonalityData
                     manSeasonalityData(nCounter - 1) = oData.GetFloat(oData.GetOrdinal("Rec" & nCounter))
                 Next
             End If
+            Finally
             oData.Close()
+            End Try
             oData = Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTemp)
 
