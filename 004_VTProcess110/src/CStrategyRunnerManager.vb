@@ -266,9 +266,13 @@ Public Class CStrategyRunnerManager
         Finally
             ' Also runs after the Return 0 path, so the separate connection is always closed
             ' when still open.
-            If (runnerAPI.Connected) Then
-                runnerAPI.Disconnect()
-            End If
+            Try
+                If (runnerAPI.Connected) Then
+                    runnerAPI.Disconnect()
+                End If
+            Finally
+                runnerAPI.Dispose()
+            End Try
         End Try
     End Function
 
