@@ -249,6 +249,7 @@ Partial Public Class CSymbol
                             nSymbolType = manSymbolTypes(i)
                         End If
                         sName = rsTemp.Fields("Name").Value
+                        rsTemp.Close()
 
                         LookupDBSymbol = True
                         Exit For
