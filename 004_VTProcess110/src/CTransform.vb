@@ -173,6 +173,7 @@ Partial Public Class CTransform
         Dim sNativeInfo As String = String.Empty
         Try
             Call DisposeClocks(sKey, bMainClockOnly, bAll)
+            If (bAll = True And bMainClockOnly = False) Then Call DisposeClocks(sKey, True, False)
 
             If (bAll = True Or bMainClockOnly = True) Then
                 ' In server game mode the profile INI is read, and an empty ProgID falls back to
@@ -816,6 +817,7 @@ Partial Public Class CTransform
                                                       colData, colGeometry, bTranformClock}
             SyncLock mcolQueuedTransforms
                 If (mcolQueuedTransforms.Contains(oGroupData.Symbol)) Then
+                    oHandle.Close()
                     Exit Sub
                 Else
                     mcolQueuedTransforms.Add(oGroupData.Symbol)
@@ -877,6 +879,7 @@ Partial Public Class CTransform
             End SyncLock
 
             oHandle.Set()
+            oHandle.Close()
         End Try
     End Sub
 
@@ -1023,7 +1026,14 @@ Partial Public Class CTransform
                     fSumHace += values1(x)
                 Next
 
-                mcolSumMultiplier(sKey0) = fSumHace
+                moSyncLock.EnterWriteLock()
+                Try
+                    If (mcolMultiplier.ContainsKey(sKey0) AndAlso mcolMultiplier(sKey0) Is colMaxHeight) Then
+                        mcolSumMultiplier(sKey0) = fSumHace
+                    End If
+                Finally
+                    moSyncLock.ExitWriteLock()
+                End Try
             End If
 
             If fSumHace <> 0 Then
@@ -2415,12 +2425,12 @@ Partial Public Class CTransform
             oLeadingClock.Key = sKey
 
             ' Here the main clock measurements must already be set. Their ProgIDs are saved under
-            ' the key's own section for the next load, and the trend measurement object itself is
-            ' shared with the main clock.
+            ' the key's own section for the next load, and the trend measurement is a new object
+            ' of the main clock's trend type.
             If (bLoadFromIni = False) Then
                 oLeadingClock.SetTransformClockLeading(moTransformClockLeading.ProgID)
                 oLeadingClock.SetTransformClockTrend(moTransformClockLeading.ProgID)
-                oLeadingClock.TransformClockTrend = moTransformClockTrend
+                oLeadingClock.TransformClockTrend = Me.CreateMeasurement(moTransformClockTrend.ProgID)
                 goProfileIni.SaveData(sKey, "LeadingIndicator", moTransformClockLeading.ProgID)
                 goProfileIni.SaveData(sKey, "LeadingIndicatorTrend", moTransformClockTrend.ProgID)
             Else
