@@ -82,9 +82,12 @@ Module modPatterns
 
         ' Removes only this symbol, periodicity and compression, so a rerun rebuilds that series
         ' from dStartDate without touching other symbols.
-        DeletePatternStats(oDP)					    'Deletes the patterns in each patterns stats table.
+        If goGlobals.LabModePatternStats Then
+            DeletePatternStats(oDP)					    'Deletes the patterns in each patterns stats table.
+        End If
 
         dDate = dStartDate
+        nPrevRecord = Integer.MinValue
         Do While (dDate < goGlobals.LabModeEndDataDate)
             nRecord = oDP.FindRecordByDate(dDate)
             '-- For Time Based the first record found is not necessarily the first index
@@ -137,6 +140,7 @@ Module modPatterns
         End If
 
         dDate = dStartDate
+        nPrevRecord = Integer.MinValue
         bDoSignal = nPatternPower >= enuPatternPower.enuPatternPower1 And nPatternPower <= enuPatternPower.enuPatternPower5
         Do While (dDate < goGlobals.LabModeEndDataDate)
             nRecord = oDP.FindRecordByDate(dDate)
@@ -255,7 +259,7 @@ Module modPatterns
             NumericToUS(oDP.Low(nRec)) & ", " & _
             NumericToUS(oDP.Close(nRec)) & ", " & _
             NumericToUS(oDP.Volume(nRec)) & ", " & _
-            NumericToUS(oDP.Open(nRec - 1)) & ", " & _
+            NumericToUS(If(nRec > 0, oDP.Close(nRec - 1), 0)) & ", " & _
             NumericToUS(oDP2.ATR(nRec)) & ", " & _
             CStr(oPatternInfo.FinalDirection(nPatternPower)) & _
             ", '" & SQLFixup(oPatternInfo.FinalShortName(nPatternPower)) & " ', ' " & _
@@ -447,7 +451,7 @@ Module modPatterns
         Dim sSQL As String
         Dim nInd As Integer
 
-        For nInd = 0 To td.Indexes.Count - 1
+        For nInd = td.Indexes.Count - 1 To 0 Step -1
             If td.Indexes(nInd).Primary Then
                 ' The name check ignores case, so the key created below is recognised on later
                 ' calls and left in place.
