@@ -53,7 +53,7 @@ Friend Class ctlAccounts
         Try
             ' msAccountName is set only by ChangeAccount, so this button acts on the last account
             ' passed there. An empty name raises no event.
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountEdit(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountEdit(msAccountName)
         Catch exc As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatExTrace)
             Call modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExTrace, True)
         End Try
@@ -62,7 +62,7 @@ Friend Class ctlAccounts
     Private Sub cmdDeleteAccount_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDeleteAccount.Click
         Dim sNatExTrace As String = String.Empty
         Try
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountRemove(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountRemove(msAccountName)
         Catch exc As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatExTrace)
             Call modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExTrace, True)
         End Try
@@ -71,7 +71,7 @@ Friend Class ctlAccounts
     Private Sub cmdImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdImport.Click
         Dim sNatExTrace As String = String.Empty
         Try
-            If msAccountName.Length > 0 Then RaiseEvent OnAccountImport(msAccountName)
+            If Not String.IsNullOrEmpty(msAccountName) Then RaiseEvent OnAccountImport(msAccountName)
         Catch exc As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatExTrace)
             Call modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatExTrace, True)
         End Try
