@@ -394,7 +394,7 @@ Friend Class ctlCashTransactions
             drTransaction = mdtTransactions.NewRow
 
             ' Any other transaction type fills only Date, Memo, Account Name and Transaction
-            ' Number; Type and the amount columns stay empty.
+            ' Number; Type gets an empty string and the amount columns stay empty.
             Select Case transTransaction.nTransType
                 Case ZenveLor.IAccount.enuTransactionType.enuDeposit
                     drTransaction("Type") = "Deposit"
@@ -416,6 +416,8 @@ Friend Class ctlCashTransactions
                     drTransaction("Out") = 0
                     drTransaction("Fees") = -transTransaction.dAmount
                     drTransaction("Net(+/-)") = -transTransaction.dAmount
+                Case Else
+                    drTransaction("Type") = String.Empty
             End Select
 
             drTransaction("Date") = transTransaction.dTransDate
