@@ -82,7 +82,7 @@ Friend Class ctlEquityCurve
         lblHitRateValue.Text = Format(oAccount.HitRate, "0.00%")
         lblPPTValue.Text = Format(oAccount.ProfitPerTrade, "0.00%")
 
-        ttMain.SetToolTip(Me.c1cOutput2D, "Equity Curve")
+        ttMain.SetToolTip(Me.c1cOutput2D, modLocalize.TL("Equity Curve"))
     End Sub
 
 End Class
