@@ -506,7 +506,7 @@ Friend Class ctlHistOrders
         InitializeGrid(oINI)
 
         Me.cmdDeleteRecord.Enabled = ((Me.tdbHistOrders.SelectedRows.Count <> 0) And Not mbVirtualBroker)
-        Me.cmdDeleteRecord.Visible = Me.cmdDeleteRecord.Enabled
+        Me.cmdDeleteRecord.Visible = Not mbVirtualBroker
 
         ' With a virtual broker the delete button is disabled and hidden, so the grid takes the
         ' full width less a small margin.
@@ -566,11 +566,12 @@ Friend Class ctlHistOrders
         mdtHistOrderLegs.Columns.Add("Quantity", Type.GetType("System.Single"))
         mdtHistOrderLegs.Columns.Add("Order Action", Type.GetType("System.Int16"))
         mdtHistOrderLegs.Columns.Add("Last Price", Type.GetType("System.Double"))
-        ReDim aColumns(1)
-        aColumns(0) = mdtHistOrderLegs.Columns("Order Number")
-        aColumns(1) = mdtHistOrderLegs.Columns("Symbol")
-        ' The leg key is Order Number plus Symbol without Account Name. Two accounts with the same
-        ' order number and leg symbol cannot both hold that leg.
+        ReDim aColumns(2)
+        aColumns(0) = mdtHistOrderLegs.Columns("Account Name")
+        aColumns(1) = mdtHistOrderLegs.Columns("Order Number")
+        aColumns(2) = mdtHistOrderLegs.Columns("Symbol")
+        ' The leg key is Account Name, Order Number and Symbol. Two accounts with the same order
+        ' number and leg symbol can each hold that leg.
         mdtHistOrderLegs.PrimaryKey = aColumns
 
     End Sub

@@ -65,6 +65,38 @@ Public Class PaperCancelTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderInTheHistoryIsDeletedWithDeleteOrders()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("ACME", 20, 21, 22)
+        Dim oClient As IBrokerClient = PaperTradingTests.ConnectedPaperBroker(NewBrokerageDB(), oMarket)
+        PaperTradingTests.OpenAccount(oClient, "Practice")
+        Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuLimit, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 100, .dLastPrice = 22, .sAccountName = "Practice"}
+        oClient.PlaceOrder(oDetails, "", Nothing)
+        Assert.Equal(1, oClient.HistOrderCollection.NumOrders)
+
+        ' The Order History page: its row clicked, then Delete Orders, answered Yes.
+        oClient.ShowOrderInfo()
+        Dim oWindow As frmBrokerManager = Application.OpenForms.OfType(Of frmBrokerManager)().Single(Function(f) f.Visible)
+        CType(Ctl(oWindow, "tabBrokerAreas"), TabControl).SelectedTab = CType(Ctl(oWindow, "tpHistOrderInfo"), TabPage)
+        Application.DoEvents()
+        Dim oGrid As DataGridView = CType(Ctl(oWindow, "tdbHistOrders"), DataGridView)
+        oGrid.Rows(0).Selected = True
+        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oGrid, {New MouseEventArgs(MouseButtons.Left, 1, 10, 30, 0)})
+        Dim oDelete As Button = CType(Ctl(oWindow, "cmdDeleteRecord"), Button)
+        Assert.True(oDelete.Visible AndAlso oDelete.Enabled)
+        WhenShown("MessageBoxForm", Sub(f)
+                                        f.Controls.OfType(Of Button)().Single(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick()
+                                    End Sub)
+        oDelete.PerformClick()
+
+        Assert.Equal(0, oClient.HistOrderCollection.NumOrders)
+        oWindow.Shutdown()
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+    <Fact>
     Public Sub AnOrderTheBrokerRefusesHandsBackTheReason()
         Dim oMarket As New CMadeMarket
         oMarket.AddStock("ACME", 20, 21, 22)
