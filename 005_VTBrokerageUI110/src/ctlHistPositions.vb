@@ -1164,7 +1164,7 @@ Friend Class ctlHistPositions
 
         'Create a temp view to find the position in the position table...
         oTempView = New DataView(mdtPositions)
-        ' The position is found without ManagerID, and only the first match is updated. If nothing
+        ' The position is found by its full key, ManagerID included. If nothing
         ' matches, nothing is added. The dates written back equal the ones matched, so the row's
         ' key does not change.
         oTempView.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & "' " & _
@@ -1175,7 +1175,8 @@ Friend Class ctlHistPositions
                 "AND [Entry Date] = '" & _
                         String.Format(mdtPositions.Locale, "{0:o}", oPosition.EntryDate) & "' " & _
                 "AND [Exit Date] = '" & _
-                        String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & "'"
+                        String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & "' " & _
+                "AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
         If oTempView.Count > 0 Then
             oRowView = oTempView.Item(0)
             Me.tdbHistPositions.SuspendLayout()
@@ -1232,7 +1233,8 @@ Friend Class ctlHistPositions
                 CStr(IIf(oPosition.ExitDate > #1/1/1970#, _
                     "AND [Exit Date] = '" & _
                             String.Format(mdtPositions.Locale, "{0:o}", oPosition.ExitDate) & "'", _
-                    ""))
+                    "")) & _
+                " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         oTransView.RowFilter = "[Account Name] = '" & SQLFixup(oPosition.AccountName) & "' " & _
                 "AND [Symbol] = '" & SQLFixup(oPosition.Symbol) & "' " & _
@@ -1246,7 +1248,8 @@ Friend Class ctlHistPositions
                 CStr(IIf(oPosition.ExitDate > #1/1/1970#, _
                     "AND [Exit Date] = '" & _
                             String.Format(mdtTransactions.Locale, "{0:o}", oPosition.ExitDate) & "'", _
-                    ""))
+                    "")) & _
+                " AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
 
         'If transaction table is visible, collapse before removing tables...
         If (Me.tdbHistPositions.ChildGrid.Visible) AndAlso (StrComp(mdvTransactions.RowFilter, oTransView.RowFilter, CompareMethod.Text) = 0) Then
@@ -1360,7 +1363,8 @@ Friend Class ctlHistPositions
                 "AND [Entry Date] = '" & _
                         String.Format(mdtTransactions.Locale, "{0:o}", oPosition.EntryDate) & "' " & _
                 "AND [Exit Date] = '" & _
-                        String.Format(mdtTransactions.Locale, "{0:o}", oPosition.ExitDate) & "'"
+                        String.Format(mdtTransactions.Locale, "{0:o}", oPosition.ExitDate) & "' " & _
+                "AND [ManagerID] = '" & SQLFixup(oPosition.ManagerID) & "'"
         If oTransView.Count > 0 Then
             Me.tdbHPTransactions.SuspendLayout()
             Try

@@ -72,4 +72,40 @@ Public Class PortfolioWindowTests
         oForm.Shutdown()
     End Sub
 
+    ''' <summary>Two closed trades in one symbol on the same days, one alone and one as a leg of a basket
+    ''' (two position managers): the broker removes the one, the other stays.</summary>
+    <Fact>
+    Public Sub ARemovedClosedPositionLeavesTheOtherManagersPositionOfThatSymbol()
+        NewBrokerageDB()
+        Dim colAccounts As IAccountCollection = New CAccountCollection
+        colAccounts.AddAccount("Growth", MadeAccount("Growth", 25000))
+        colAccounts.SetDefaultAccount("Growth")
+        Dim colHistory As IPositionHistCollection = New CPositionHistCollection
+        Dim aoClosed(1) As IPosition
+        For i As Integer = 0 To 1
+            Dim oManager As IPositionManager = MadePositions.Manager("Growth", "MSFT")
+            oManager.ID = "Growth-MSFT-" & i
+            aoClosed(i) = MadePositions.AddStock(oManager, 100 * (i + 1), 410.5)
+            aoClosed(i).ManagerID = oManager.ID
+            aoClosed(i).ExitDate = #3/6/2025#
+            colHistory.AddPosition(oManager)
+        Next
+
+        Dim oForm As New frmBrokerManager
+        oForm.Initialize(True, False, False, False, MadeObject(Of IBrokerClient).Make("Broker", "Paper", "PaperBased", True), MadeObject(Of ITradePlanManager).Make(), MadeObject(Of IOTUtility).Make(), 0)
+        oForm.AccountsAdded(colAccounts)
+        oForm.HistPositionsAdded(colHistory)
+        oForm.Show()
+        Application.DoEvents()
+        Dim oHistory As C1TrueDBGrid = Grid(oForm, "tdbHistPositions")
+        Assert.Equal(2, oHistory.RowCount)
+
+        CType(oForm, IPositionEventsNotify).PositionHistoryRemoved(aoClosed(0))
+        Application.DoEvents()
+        Assert.Equal(1, oHistory.RowCount)
+        Assert.Equal(200.0F, CSng(oHistory.Columns("Quantity").CellValue(0)))
+        Assert.Equal("", ErrorLog())
+        oForm.Shutdown()
+    End Sub
+
 End Class
