@@ -1087,7 +1087,7 @@ Friend Class ctlNotifyConfirm
 				"' AND [SymbolType] = " & CStr(oNotification.SymbolType) & _
 				" AND [Periodicity] = " & CStr(oNotification.Periodicity) & _
 				" AND [Compression] = " & CStr(oNotification.Compression) & _
-				" AND [Date] = '" & CStr(oNotification.Date) & "'" & _
+				" AND [Date] = '" & String.Format(mdtNotifications.Locale, "{0:o}", oNotification.Date) & "'" & _
 				" AND [Open] = " & bOpen
 
 			' Each Delete shrinks this filtered view, so index 0 always holds the next match;
