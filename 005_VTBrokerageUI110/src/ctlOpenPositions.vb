@@ -950,8 +950,10 @@ Friend Class ctlOpenPositions
         moCustomSort = New CCustomSort
         ' With nothing saved, positions are unsorted and transactions are sorted by ascending
         ' Transaction Date.
+        mdvGrouping.Sort = oINI.LoadData(INI_SECTION_SETTINGS, INI_ITEM_OPEN_GROUPINGS_SORT, "")
         mdvPositions.Sort = oINI.LoadData(INI_SECTION_SETTINGS, INI_ITEM_OPEN_POSITIONS_SORT, "")
         mdvTransactions.Sort = oINI.LoadData(INI_SECTION_SETTINGS, INI_ITEM_OPEN_TRANSACTIONS_SORT, "[Transaction Date] Asc")
+        moCustomSort.SetSort(tdbOPGrouping.Splits.Item(0).DisplayColumns, mdvGrouping.Sort)
         moCustomSort.SetSort(tdbOpenPositions.Splits.Item(0).DisplayColumns, mdvPositions.Sort)
         moCustomSort.SetSort(tdbOPTransactions.Splits.Item(0).DisplayColumns, mdvTransactions.Sort)
 
@@ -1194,6 +1196,7 @@ Friend Class ctlOpenPositions
             mnuCloseAllBaskets.Visible = optDisplayBasket.Checked
             mnuGroupingSeparator.Visible = (optDisplayOptions.Checked OrElse optDisplayBasket.Checked OrElse optDisplayThrottle.Checked)
             mnuCloseThrottleTrade.Visible = optDisplayThrottle.Checked
+            mnuCloseAllThrottleTrades.Visible = optDisplayThrottle.Checked
 
             tdbOPGrouping.ChildGrid = tdbOpenPositions
             tdbOPGrouping.Visible = True
