@@ -519,13 +519,15 @@ Public Class frmBrokerManager
             'every time to this tab, the graph has to recalc to reflect perhaps disposal of positions outside of this application
             If tabBrokerAreas.SelectedTab Is tpEquityCurveInfo Then
                 ' Combo items are account names, so the item text is the account to recalculate.
-                Dim sAccount As String = cmbAccount.SelectedItem.ToString
-                goMouse.Busy()
-                Try
-                    RaiseEvent OnCalculateEquity(sAccount)
-                Finally
-                    goMouse.Done()
-                End Try
+                If cmbAccount.SelectedItem IsNot Nothing Then
+                    Dim sAccount As String = cmbAccount.SelectedItem.ToString
+                    goMouse.Busy()
+                    Try
+                        RaiseEvent OnCalculateEquity(sAccount)
+                    Finally
+                        goMouse.Done()
+                    End Try
+                End If
             ElseIf tabBrokerAreas.SelectedIndex = 4 Then 'bug fix, focus not retained
                 ctlHistPositions.Focus()
             End If
