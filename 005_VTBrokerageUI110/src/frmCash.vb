@@ -193,7 +193,7 @@ Public Class frmCash
 
             tTransaction.dTransDate = CDate(txtDate.Text)
 
-            tTransaction.sMemo = ZenveLor.modLocalize.TL(txtMemo.Text)
+            tTransaction.sMemo = txtMemo.Text
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
