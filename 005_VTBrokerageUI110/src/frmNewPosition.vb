@@ -175,6 +175,7 @@ Public Class frmNewPosition
                 Array.Sort(moPosition.Transactions, New CTransactionSorter)
                 AddTransactions(moPosition)
             End If
+            frmNewTrans.Dispose()
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStackTrace, True)
         End Try
@@ -202,8 +203,8 @@ Public Class frmNewPosition
                 ' Quantity in the table is the absolute value, so the value passed to the edit
                 ' dialog is never negative.
                 oTrans.fQuantity = CSng(mdvTransactions(nRow).Item("Quantity"))
-                oTrans.dPrice = CSng(mdvTransactions(nRow).Item("Price"))
-                oTrans.dCommission = CSng(mdvTransactions(nRow).Item("Commission"))
+                oTrans.dPrice = CDbl(mdvTransactions(nRow).Item("Price"))
+                oTrans.dCommission = CDbl(mdvTransactions(nRow).Item("Commission"))
                 oTrans.dAmount = CDbl(mdvTransactions(nRow).Item("Transaction Amount"))
                 ' This is the array index given by AddTransactions, not a stored identifier.
                 nMode = CInt(mdvTransactions(nRow).Item("Transaction Number"))
@@ -217,6 +218,7 @@ Public Class frmNewPosition
                     Array.Sort(moPosition.Transactions, New CTransactionSorter)
                     AddTransactions(moPosition)
                 End If
+                frmNewTrans.Dispose()
             Else
 
                 MsgBox(TL("Select a transaction to edit."), MsgBoxStyle.Information, TL("Edit Transaction"))
