@@ -358,6 +358,11 @@ Public Class frmOrderSetup
 
         End If
 
+        If cmbOrder.SelectedIndex < 0 OrElse cmbOrderRoutes.SelectedIndex < 0 OrElse cmbType.SelectedIndex < 0 OrElse cmbTime.SelectedIndex < 0 Then
+            MsgBox(TL("You must select an order action, route, type and time in force.  Please re-select."), MsgBoxStyle.Information, TL("Invalid Order"))
+            Return False
+        End If
+
         Dim eOrderType As ZenveLor.IOrder.enuOrderType
 
         eOrderType = manOrderTypes(cmbType.SelectedIndex)
