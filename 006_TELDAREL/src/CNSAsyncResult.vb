@@ -6,7 +6,7 @@ Public Class CNSAsyncResult
     Private moCallback As AsyncCallback
     Private mbCompleted As Boolean
     Private mbCompletedSynchronous As Boolean
-    Private moWaitHandle As System.Threading.AutoResetEvent
+    Private moWaitHandle As System.Threading.ManualResetEvent
     Private moException As Exception
     Private moSyncLock As VelnoMex.CNSLock
 
@@ -17,7 +17,7 @@ Public Class CNSAsyncResult
         moSyncLock = New VelnoMex.CNSLock("", "NSAsyncResult", 10000)
         moSyncLock.AcquireWriterLock()
         Try
-            moWaitHandle = New System.Threading.AutoResetEvent(False)
+            moWaitHandle = New System.Threading.ManualResetEvent(False)
             mbCompleted = False
         Finally
             moSyncLock.ReleaseWriterLock()
