@@ -24,6 +24,7 @@ Public Class CWebComm
     Private moOTWebService As OTWebService.OTWebService
 
     Private mbCheckedMessages As Boolean
+    Private ReadOnly moCheckMessagesLock As New Object
 
     Const OT_SITE_KEY As String = "YOUR_SITE_KEY"
 
@@ -607,7 +608,10 @@ Public Class CWebComm
         Try
             'Its possible we are checking on more than one thread at once at startup
             '  We only want to check once per instance
-            If mbCheckedMessages Then Exit Sub
+            SyncLock moCheckMessagesLock
+                If mbCheckedMessages Then Exit Sub
+                mbCheckedMessages = True
+            End SyncLock
 
             oIni = New CIni(sOTINIPath, "INI")
 
@@ -639,6 +643,9 @@ Public Class CWebComm
         Catch ex As Exception
             'No reason to halt the app due to network errors
             modOTError.LogException(ex)
+            SyncLock moCheckMessagesLock
+                mbCheckedMessages = False
+            End SyncLock
         End Try
 
     End Sub
