@@ -26,8 +26,7 @@ Public MustInherit Class CCalculationsBase
         enuTrendline 'Trendline data
         enuPointAndFigure 'P&F data
         ''' <summary>
-        ''' CompareArrays has no case for enuDate, so a calculation exposing a date array reaches
-        ''' Case Else and throws NotSupportedException during comparison.
+        ''' CompareArrays compares date arrays by length, then element by element.
         ''' </summary>
         enuDate
     End Enum
@@ -225,6 +224,8 @@ Public MustInherit Class CCalculationsBase
         Dim a2 As Integer()
         Dim af1 As Single()
         Dim af2 As Single()
+        Dim ad1 As Date()
+        Dim ad2 As Date()
         For i = 0 To oCalc1.NumArrays - 1
             Select Case oCalc1.ArrayType(i)
                 Case enumCalculationArrayType.enuSingle
@@ -293,6 +294,26 @@ Public MustInherit Class CCalculationsBase
                     ' full chart data.
                     nRetValue = ComparePFData(oCalc1, oCalc2)
                     If nRetValue <> 0 Then Return nRetValue
+                Case enumCalculationArrayType.enuDate
+                    ad1 = oCalc1.ArrayDateData(i)
+                    ad2 = oCalc2.ArrayDateData(i)
+                    If ad1 IsNot Nothing And ad2 IsNot Nothing Then
+                        If ad1.Length <> ad2.Length Then
+                            Return IIf(ad2.Length - ad1.Length > 0, -1, 1)
+                        Else
+                            Dim j As Integer
+                            For j = 0 To ad1.Length - 1
+                                If ad1(j) <> ad2(j) Then
+                                    Return IIf(ad2(j) > ad1(j), -1, 1)
+                                End If
+                            Next j
+                        End If
+                        'One array is unitialized - compare null values with array
+                    ElseIf ad1 Is Nothing And ad2 IsNot Nothing Then
+                        Return -1
+                    ElseIf ad1 IsNot Nothing And ad2 Is Nothing Then
+                        Return 1
+                    End If
                 Case Else
                     Throw New System.NotSupportedException("Unknown array type")
             End Select
@@ -408,13 +429,13 @@ Public MustInherit Class CCalculationsBase
     End Function
 
     ''' <summary>
-    ''' Passes the other object first and Me second, so a positive result means oObj ranks above
-    ''' this instance, and CompareTo(Nothing) returns -1.
+    ''' Passes Me first and the other object second, so a positive result means this instance ranks
+    ''' above oObj, and CompareTo(Nothing) returns 1.
     ''' </summary>
     Public Overloads Function CompareTo(ByVal oObj As Object) As Integer Implements IComparable.CompareTo
         Dim sStackTrace As String = String.Empty
         Try
-            Return Compare(oObj, Me)
+            Return Compare(Me, oObj)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
         End Try
