@@ -110,10 +110,12 @@ Public Class CConditionManager
                 Exit Function
             End If
             With moDBResults.QueryDefs(CONDITION_INFO_TABLE & QUERYDEF_DELETE)
-                ' Deletes by text, not index; cached text for that index stays in mcolConditions.
+                ' Deletes by text, not index; cached text for that index is dropped below.
                 .Parameters("parCondition").Value = msCondition
                 .Execute()
             End With
+            mcolConditions.Remove(mnConditionIndex)
+            mnConditionIndex = -1
             Return True
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, False)
