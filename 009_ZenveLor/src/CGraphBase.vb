@@ -343,7 +343,6 @@ Public MustInherit Class CGraphBase
                 Case enuGraphType.enuGraphTypeSupport
                     lOx1 = lX1
                     lOy1 = lY1
-                    lOy2 = lY2
             End Select
 
             lUx1 = oPCD.XDevToUser(lOx1, mlScale)
