@@ -22,11 +22,11 @@ Public Class COleConvertor
 
         Try
             ' The result is taken before the host is disposed, so the returned picture does not
-            ' depend on the host staying alive. If the conversion throws, Dispose is not reached.
-            Dim o As New CAxHost
-            Dim oResult As stdole.IPictureDisp = o.IPictureDispFromPicture(oImage)
-            o.Dispose()
-            IPictureDispFromPicture = oResult
+            ' depend on the host staying alive. The host is disposed even if the conversion throws.
+            Using o As New CAxHost
+                Dim oResult As stdole.IPictureDisp = o.IPictureDispFromPicture(oImage)
+                IPictureDispFromPicture = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -46,10 +46,10 @@ Public Class COleConvertor
             ' Unlike the image-to-OLE conversion without the Disp form, a cursor that fails with
             ' ExternalException comes back as an empty StdPicture rather than reaching the filter
             ' below.
-            Dim o As New CAxHost
-            Dim oResult As stdole.IPictureDisp = o.IPictureDispFromCursor(oCursor)
-            o.Dispose()
-            IPictureDispFromCursor = oResult
+            Using o As New CAxHost
+                Dim oResult As stdole.IPictureDisp = o.IPictureDispFromCursor(oCursor)
+                IPictureDispFromCursor = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -66,10 +66,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As stdole.IPicture = o.IPictureFromPicture(oImage)
-            o.Dispose()
-            IPictureFromPicture = oResult
+            Using o As New CAxHost
+                Dim oResult As stdole.IPicture = o.IPictureFromPicture(oImage)
+                IPictureFromPicture = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -86,10 +86,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As System.Drawing.Image = o.PictureFromIPictureDisp(oPicture)
-            o.Dispose()
-            PictureFromIPictureDisp = oResult
+            Using o As New CAxHost
+                Dim oResult As System.Drawing.Image = o.PictureFromIPictureDisp(oPicture)
+                PictureFromIPictureDisp = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -106,10 +106,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As System.Drawing.Image = o.PictureFromIPicture(oPicture)
-            o.Dispose()
-            PictureFromIPicture = oResult
+            Using o As New CAxHost
+                Dim oResult As System.Drawing.Image = o.PictureFromIPicture(oPicture)
+                PictureFromIPicture = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -126,10 +126,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As Font = o.FontFromIFontDisp(oIFont)
-            o.Dispose()
-            FontFromIFontDisp = oResult
+            Using o As New CAxHost
+                Dim oResult As Font = o.FontFromIFontDisp(oIFont)
+                FontFromIFontDisp = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -146,10 +146,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As Font = o.FontFromIFont(oIFont)
-            o.Dispose()
-            FontFromIFont = oResult
+            Using o As New CAxHost
+                Dim oResult As Font = o.FontFromIFont(oIFont)
+                FontFromIFont = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -166,10 +166,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As stdole.IFontDisp = o.IFontDispFromFont(oFont)
-            o.Dispose()
-            IFontDispFromFont = oResult
+            Using o As New CAxHost
+                Dim oResult As stdole.IFontDisp = o.IFontDispFromFont(oFont)
+                IFontDispFromFont = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
@@ -186,10 +186,10 @@ Public Class COleConvertor
         sOleConvertor = String.Empty
 
         Try
-            Dim o As New CAxHost
-            Dim oResult As stdole.IFont = o.IFontFromFont(oFont)
-            o.Dispose()
-            IFontFromFont = oResult
+            Using o As New CAxHost
+                Dim oResult As stdole.IFont = o.IFontFromFont(oFont)
+                IFontFromFont = oResult
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOleConvertor)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOleConvertor, False)
