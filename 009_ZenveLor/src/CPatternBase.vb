@@ -247,7 +247,7 @@ Public MustInherit Class CPatternBase
                         sDescription.Length + Len(New Short) + _
                         Len(New Short) + Len(New Short) + _
                         Len(New Double) + Len(New Double) + _
-                        Len(New Double) + Len(New Integer) + Len(New Boolean) + Len(New Boolean) + _
+                        Len(New Double) + Len(New Integer) + Len(New Byte) + Len(New Byte) + _
                         Len(New Short) + Len(New Double) + Len(New Integer) + _
                         Len(New Double) + Len(New Double) + anBlobData.Length
 
