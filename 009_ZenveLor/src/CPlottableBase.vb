@@ -1166,7 +1166,7 @@ Public MustInherit Class CPlottableBase
         Dim sCatch As String = String.Empty
         Try
             Dim oDPTemp As CNSDPBase = Nothing
-            If msSymbol.Length = 0 Then Return True
+            If String.IsNullOrEmpty(msSymbol) Then Return True
             If mbSymbolResolved = False Then
                 'Check to see if symbol is valid
                 oDPTemp = oDP.GetDPEx(msSymbol, "", "", enuSymbolType.enuSymbolTypeInvalid, oDP.Periodicity, oDP.Compression)
@@ -1181,6 +1181,10 @@ Public MustInherit Class CPlottableBase
                 ' Later calls skip this block once the flag is set, whether or not the data
                 ' reference below is obtained.
                 mbSymbolResolved = True
+                If moDataReference IsNot Nothing Then
+                    goIDataServer.FreeDataReference(moDataReference, Nothing, Nothing)
+                    moDataReference = Nothing
+                End If
                 moDataReference = goIDataServer.GetDataReference(msSymbol, msCountry, msExchange, mnSymbolType, Nothing, Nothing)
                 If moDataReference Is Nothing Then
                     Return False
