@@ -68,6 +68,7 @@ Partial Public Class CPositionInfo
             oPos.Bid = mfBid
             oPos.Last = mfLast
             oPos.Volume = mfVolume
+            oPos.IVActual = mfIV
             oPos.Margin = mdMargin
             oPos.Contract = moContract
             oPos.OrderClass = mnOrderClass
