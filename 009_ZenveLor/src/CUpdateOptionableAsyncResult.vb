@@ -21,9 +21,9 @@ Public Class CUpdateOptionableAsyncResult
     ''' </summary>
     Private mbCompleted, mbCompletedSynchronous As Boolean
     ''' <summary>
-    ''' An AutoResetEvent releases one waiting thread for each Set and then resets itself.
+    ''' A ManualResetEvent stays signalled after Set and releases every waiting thread.
     ''' </summary>
-    Private moWaitHandle As AutoResetEvent
+    Private moWaitHandle As ManualResetEvent
     Private moException As Exception
     Private moSyncLock As ReaderWriterLockSlim
 #End Region
@@ -36,7 +36,7 @@ Public Class CUpdateOptionableAsyncResult
         mnSymbolType = nSymbolType
         moState = oState
         moCallback = oCallback
-        moWaitHandle = New AutoResetEvent(False)
+        moWaitHandle = New ManualResetEvent(False)
         moSyncLock = New ReaderWriterLockSlim()
     End Sub
 
