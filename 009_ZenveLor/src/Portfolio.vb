@@ -441,6 +441,8 @@ End Class
             oMirror.sExchange = sExchange
             oMirror.nSymbolType = nSymbolType
             oMirror.fQuantity = fQuantity
+            oMirror.nOrderType = nOrderType
+            oMirror.nOrderEvent = nOrderEvent
             oMirror.nTBO = nTBO
             oMirror.dDate = dDate
             oMirror.fPrice = fPrice
