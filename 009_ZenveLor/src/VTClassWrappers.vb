@@ -602,7 +602,7 @@ Public Structure TypeHotStrategyFinderSettings
                 Exit Function
             End If
 
-            ' When exactly one side is Nothing, the result is -1 whichever side it is.
+            ' When exactly one side is Nothing, that side sorts first.
             ' String.CompareTo compares using the current culture.
             Select Case True
                 Case sRankBy IsNot Nothing And tSettings.sRankBy IsNot Nothing
@@ -612,7 +612,7 @@ Public Structure TypeHotStrategyFinderSettings
                 Case sRankBy Is Nothing And tSettings.sRankBy IsNot Nothing
                     nReturn = -1
                 Case sRankBy IsNot Nothing And tSettings.sRankBy Is Nothing
-                    nReturn = -1
+                    nReturn = 1
             End Select
             If nReturn <> 0 Then
                 CompareTo = nReturn
