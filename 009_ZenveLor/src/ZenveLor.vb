@@ -80,7 +80,7 @@ Public Structure TypeBarInfo
 
     ''' <summary>
     ''' Dates are compared to the whole second first, and the quote decides only when the
-    ''' seconds match. If the filter accepts an exception, the result is 0, which reads as
+    ''' seconds match and bQuotes is True. If the filter accepts an exception, the result is 0, which reads as
     ''' equal.
     ''' </summary>
     Public Function CompareTo(ByVal tBar As TypeBarInfo, ByVal bQuotes As Boolean) As Integer
@@ -93,7 +93,7 @@ Public Structure TypeBarInfo
             ' Example: 10:00:00.400 and 10:00:00.900 compare equal here, while 10:00:00 and
             ' 10:00:01 return -1.
             nReturn = CompareDates(dDate, tBar.dDate)
-            If nReturn <> 0 Then Return nReturn
+            If nReturn <> 0 OrElse Not bQuotes Then Return nReturn
 
             ' This call resolves to the Object overload, which boxes the quote and compares
             ' all six fields exactly, without rounding.
