@@ -215,9 +215,9 @@ Error_Handler:
             modOTError.LogError(Err.GetException(), Err.Number, Err.Description, vbNullString, False)
         End Get
         Set(ByVal Value As Single)
-            ' This does not set mbDirty, so a new value appears only on the next redraw caused by
-            ' another change.
+            ' A new value requests a redraw.
             mfLeadingIndicatorPositive = Value
+            mbDirty = True
         End Set
     End Property
 
@@ -233,8 +233,9 @@ Error_Handler:
             modOTError.LogError(Err.GetException(), Err.Number, Err.Description, vbNullString, False)
         End Get
         Set(ByVal Value As Single)
-            ' As with LeadingIndicatorPositive, no redraw is requested.
+            ' As with LeadingIndicatorPositive, a redraw is requested.
             mfLeadingIndicatorNegative = Value
+            mbDirty = True
         End Set
     End Property
 
@@ -286,23 +287,27 @@ Error_Handler:
     Private Sub CalculateHalfCircle()
         Static mfWidthOld As Single
         Static mfHeightOld As Single
+        Static fPercentOld As Single
+        Static nSlicesOld As Integer
         Dim fPercent As Single
         Dim fPercentPos As Single
         Dim sCaption As String
 
         sCaption = ""
 
-        ' Points are rebuilt only when width or height changed since the last call. A change of
-        ' mnSlices or of the caption alone keeps the old arrays.
-        If mfWidth = mfWidthOld And mfHeight = mfHeightOld Then Exit Sub
+        CalcCaption(fPercent, sCaption)
+
+        ' Points are rebuilt only when width, height, caption height or mnSlices changed since
+        ' the last call.
+        If mfWidth = mfWidthOld And mfHeight = mfHeightOld And fPercent = fPercentOld And mnSlices = nSlicesOld Then Exit Sub
         mfWidthOld = mfWidth
         mfHeightOld = mfHeight
+        fPercentOld = fPercent
+        nSlicesOld = mnSlices
 
         ' The arrays hold mnSlices + 1 points, one per slice edge.
         ReDim mafCircleX(mnSlices)
         ReDim mafCircleY(mnSlices)
-
-        CalcCaption(fPercent, sCaption)
 
         For i As Integer = 0 To mnSlices
             ' fPercentPos runs from -1 at point 0 to +1 at point mnSlices, so the angle sweeps
@@ -574,6 +579,7 @@ Error_Handler:
         Dim bHandled As Boolean
         Dim bMouseUpHandled As Boolean
         Dim bCancel As Boolean
+        Dim nAlarmButtonXPos As Integer
 
         bMouseUpHandled = True
 
@@ -590,12 +596,17 @@ Error_Handler:
             ' buttons.
             If (nButton <> enuMouseButtons.enuLeftButton) Or (nShift <> 0) Then
                 moClient.SetClickedClock(nButton, nShift, msName, mbAlertActive, mbAlertsEnabled, mbAlertsVisible, False)
+                mbClicked = False
+                SetDirty("IOTGraph_MouseUp")
             Else
 
+                nAlarmButtonXPos = mfWidth - (mfCapHeight / 2) - 14
+                nAlarmButtonXPos = ((nAlarmButtonXPos - 17) / 2) + 1
+
                 'Button  AlarmsEnabled
-                If fX >= mfX + 5 And fX <= (mfX + 5 + 19) And fY >= (mfY + 3) And fY <= (mfY + 3 + 19) Then
-                    ' The hit box is fixed at 5 to 24 px from the left and 3 to 22 px from the top
-                    ' of the control.
+                If fX >= (mfX + fOriX + nAlarmButtonXPos - 1) And fX <= (mfX + fOriX + nAlarmButtonXPos - 1 + 19) And fY >= (mfY + fOriY + 3) And fY <= (mfY + fOriY + 3 + 19) Then
+                    ' The hit box matches the drawn button, 3 to 22 px from the top of the
+                    ' control.
                     AlertsEnabled = Not mbAlertsEnabled
                     mbDirty = True
 
@@ -612,9 +623,9 @@ Error_Handler:
                 End If
 
                 'Button Silence
-                If mbAlertActive = True And fX >= mfX + 4 And fX <= (mfX + 4 + 19) And fY >= (mfY + mfCapHeight - 16) And fY <= (mfY + mfCapHeight - 14 + 14 - 2) Then
-                    ' This applies only while an alert is active. The box spans 4 to 23 px from
-                    ' the left and from mfCapHeight - 16 to mfCapHeight - 2 from the top.
+                If mbAlertActive = True And fX >= (mfX + fOriX + nAlarmButtonXPos - 2) And fX <= (mfX + fOriX + nAlarmButtonXPos - 2 + 19) And fY >= (mfY + fOriY + mfCapHeight - 16) And fY <= (mfY + fOriY + mfCapHeight - 14 + 14 - 2) Then
+                    ' This applies only while an alert is active. The box matches the drawn
+                    ' button, from mfCapHeight - 16 to mfCapHeight - 2 from the top.
                     AlertActive = False
                     mbDirty = True
 

@@ -130,4 +130,21 @@ Public Class ControlTests
         Click(oCheck, 20, 20)
         Assert.Equal(CShort(0), oCheck.Value)
     End Sub
+
+    ''' <summary>
+    ''' A 120 x 120 clock at (10, 10) with no caption draws its speaker button left of the 14 pixel
+    ''' scale: (120 - 60 - 14 - 17) / 2 + 1 = 15.5, so from x 10 + 16 - 1 = 25 to 44 and y 13 to 32.
+    ''' A click on it switches the alerts on, a second one off again.
+    ''' </summary>
+    <Fact>
+    Public Sub ClickingTheClocksSpeakerButtonSwitchesItsAlerts()
+        Dim oClock As CControlClock = Place(New CControlClock, 10, 10, 120, 120)
+        oClock.AlertsVisible = True
+        CType(oClock, IOTGraph).Draw(0, 0, 0, 0, 0, 0)
+
+        Click(oClock, 40, 20)
+        Assert.True(oClock.AlertsEnabled)
+        Click(oClock, 40, 20)
+        Assert.False(oClock.AlertsEnabled)
+    End Sub
 End Class
