@@ -434,9 +434,9 @@ Imports ZenveLor
                 ' MouseUp, so the highlight follows the row a release would pick.
                 fRow = (fY - mfY - fOriY - mfHeight) / (mfTextHeight)
                 If fRow >= 0 And Fix(fRow) < mnListCount Then
-                    If mnListSelected <> CInt(fRow) Then
+                    If mnListSelected <> CInt(Fix(fRow)) Then
 
-                        mnListSelected = fRow
+                        mnListSelected = CInt(Fix(fRow))
                         SetDirty("IOTGraph_MouseMove")
                     End If
                 End If
@@ -485,9 +485,9 @@ Imports ZenveLor
                 ' on the box open the list. For example, a box 20 high with rows 14 high and a
                 ' release 27 below its top gives (27 - 20) / 14 = 0.5, which is row 0.
                 fRow = (fY - mfY - fOriY - mfHeight) / (mfTextHeight)
-                If fRow >= 0 And CInt(fRow) < mnListCount Then
+                If fRow >= 0 And Fix(fRow) < mnListCount Then
                     mbClicked = False
-                    mnListIndex = fRow
+                    mnListIndex = CInt(Fix(fRow))
                     ' ListIndex is already updated and the list closed before Click is raised, so
                     ' handlers read the new selection.
                     RaiseEvent Click()

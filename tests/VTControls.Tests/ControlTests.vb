@@ -132,6 +132,26 @@ Public Class ControlTests
     End Sub
 
     ''' <summary>
+    ''' A 100 x 20 combo box at (10, 10) with three items, opened by a click on its box; its rows are
+    ''' 13 high under the box (from y 30), so y 52 lies in the lower part of the second row (1.7 rows
+    ''' down): a release there picks "B".
+    ''' </summary>
+    <Fact>
+    Public Sub AComboBoxPicksTheRowReleasedOn()
+        Dim oCombo As CControlComboBox = Place(New CControlComboBox, 10, 10, 100, 20)
+        oCombo.Clear()
+        For Each sItem As String In {"A", "B", "C"}
+            oCombo.AddItem(sItem)
+        Next
+        CType(oCombo, IOTGraph).Draw(0, 0, 0, 0, 0, 0)
+
+        Click(oCombo, 50, 20)
+        Click(oCombo, 50, 52)
+
+        Assert.Equal(1, oCombo.ListIndex)
+    End Sub
+
+    ''' <summary>
     ''' A 120 x 120 clock at (10, 10) with no caption draws its speaker button left of the 14 pixel
     ''' scale: (120 - 60 - 14 - 17) / 2 + 1 = 15.5, so from x 10 + 16 - 1 = 25 to 44 and y 13 to 32.
     ''' A click on it switches the alerts on, a second one off again.
