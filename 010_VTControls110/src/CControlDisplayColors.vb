@@ -62,13 +62,13 @@ Imports ZenveLor.modOTError
         Dim fStep As Single
         Dim i As Integer
 
-        ' A single colour has upper bound 0, so returning here keeps the step calculation below
-        ' from dividing by zero.
-        If UBound(malColors) = 0 Then
+        ' With no colours set, or a single colour (upper bound 0), nothing is drawn and the
+        ' routine returns here.
+        If malColors Is Nothing OrElse UBound(malColors) = 0 Then
             Exit Sub
         End If
 
-        fStep = mfWidth / UBound(malColors)
+        fStep = mfWidth / (UBound(malColors) + 1)
 
         For i = 0 To UBound(malColors)
             moPicture.Line(38, mfX + (fStep * i), mfY, mfX + (fStep * (i + 1)), mfY + mfHeight, malColors(i))
