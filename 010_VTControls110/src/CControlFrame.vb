@@ -813,6 +813,9 @@ Partial Public Class CControlFrame
                     Exit Function
                 End If
             Next
+        ElseIf mbClicked Then
+            mbClicked = False
+            mbDirty = True
         End If
         
     End Function
@@ -823,9 +826,11 @@ Partial Public Class CControlFrame
         Dim bHandled As Boolean
         Dim oControl As IVTControls
         
-        ' Unlike the other mouse handlers, this does not check the sliding state, so double clicks
-        ' still reach the children of a slid-out frame.
+        ' Like the other mouse handlers, this ignores double clicks while the frame is fully slid
+        ' out.
         If Not (mbEnabled And mbVisible) Then Exit Function
+
+        If mnSlidingState = IVTControls.enuSlidingState.enuSlidingStateMinimized Then Exit Function
         
         ' if point is in bounds
         If fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight Then
