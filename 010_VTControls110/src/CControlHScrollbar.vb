@@ -328,7 +328,7 @@ ErrHandler:
 
             Call CalculateSliderPosition(gaoTexture(mnStyle), fSliderX, fSliderY)
             fSliderX = fSliderX + fOriX + mfX
-            fSliderY = fSliderY + fOriY + mfX
+            fSliderY = fSliderY + fOriY + mfY
 
             ' Offset of the pointer from the slider's left edge at grab time. Dragging subtracts
             ' it so the slider keeps its grab point instead of jumping its edge to the pointer.
