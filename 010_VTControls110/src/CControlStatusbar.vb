@@ -342,7 +342,7 @@ Public Class CControlStatusbar
 
         ' Once a spring panel takes the remainder, fWidth is zeroed, so the equal-size fallback
         ' below only runs when SpringPanel is negative.
-        If mnSpringPanel >= 0 Then
+        If mnSpringPanel >= 0 AndAlso mnSpringPanel < mnNumPanels Then
             matPanels(mnSpringPanel).fWidth = fWidth
             fWidth = 0
         End If
@@ -512,7 +512,7 @@ Public Class CControlStatusbar
                     mdTooltipTime = Now()
                     moClient.HideToolTip(Me)
                     fThisPanelStart = mfX + fOriX
-                    For nPanel = 0 To UBound(matPanels)
+                    For nPanel = 0 To mnNumPanels - 1
                         ' When no panel spans fX, for example past the last panel, mnClickedPanel
                         ' keeps its previous value and Click still fires.
                         If fX >= fThisPanelStart And fX <= fThisPanelStart + matPanels(nPanel).fWidth Then
