@@ -40,14 +40,14 @@ Public Class CControlWorldGrid
             fCellHeight = 150
 
             '//creating the columns
-            nColumnCount = mfHeight / fCellHeight
+            nColumnCount = CInt(Math.Floor(mfHeight / fCellHeight))
 
             For nColumn = 0 To nColumnCount
                 moPicture.Line(0, mfX, mfY + nColumn * fCellHeight, mfX + mfWidth, mfY + nColumn * fCellHeight, mlForeColor)
             Next
 
             ' The same rule applies to vertical lines across the width.
-            nColumnCount = mfWidth / fCellWidth
+            nColumnCount = CInt(Math.Floor(mfWidth / fCellWidth))
 
             For nColumn = 0 To nColumnCount
                 moPicture.Line(0, mfX + nColumn * fCellWidth, mfY, mfX + nColumn * fCellWidth, mfY + mfHeight, mlForeColor)
