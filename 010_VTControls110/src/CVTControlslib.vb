@@ -104,10 +104,11 @@ Public Class CVTControlsLib
             Dim e As Exception
 
             Try
-                ' The flag picks -1 or -2 as the error number. The inner Catch ends the exception
-                ' here, so the outer handler never logs it.
+                ' The flag picks -1 or -2 as the error number. The inner Catch logs the exception
+                ' and ends it here, so the outer handler never sees it.
                 Err.Raise(modUtility.TIIf(bErrorHasBeenSolved, -1, -2), "CVTControls.TestErrorHandling", "Testing error handling")
             Catch e
+                modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace, False)
             End Try
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
