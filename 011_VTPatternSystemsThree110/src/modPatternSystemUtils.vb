@@ -111,7 +111,7 @@ Public Module modPatternSystemUtils
                         Dim y As Integer = lBarCount + 1
                         ' Looks ahead through the results that end on the same record. If one of
                         ' them is a qualifying buy, the signal here is turned into a buy.
-                        Do While y < UBound(tResults) AndAlso oDP.FindRecordByDate(tResults(y).dEndDate) = lNewEndRec
+                        Do While y <= UBound(tResults) AndAlso oDP.FindRecordByDate(tResults(y).dEndDate) = lNewEndRec
                             'get new start rec
                             nStartRec = oDP.FindRecordByDate(tResults(y).dStartDate)
                             If tResults(y).nDirection = CPatternBase.enuSignalSign.enuLong And _
@@ -123,7 +123,7 @@ Public Module modPatternSystemUtils
                             y += 1
 
                             'get start rec of new pattern
-                            nStartRec = oDP.FindRecordByDate(tResults(y).dStartDate)
+                            If y <= UBound(tResults) Then nStartRec = oDP.FindRecordByDate(tResults(y).dStartDate)
                             bSignal = False
 
                         Loop
@@ -226,7 +226,7 @@ Public Module modPatternSystemUtils
                 'store measurement in the location of the signal
                 lSignalRec = oDP.FindRecordByDate(oResults(nCtr).dEndDate)
                 ' When several patterns end on the same record, the last one in result order wins.
-                If lSignalRec <= nEndRec + 1 Then
+                If lSignalRec >= 0 AndAlso lSignalRec <= nEndRec + 1 Then
                     afMeasurements(lSignalRec) = oResults(nCtr).afMeasurements(nIndex)
                 End If
             Next nCtr
