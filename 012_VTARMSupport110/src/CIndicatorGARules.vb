@@ -156,7 +156,16 @@ Public Class CIndicatorGARules
 
          ' Analyze runs only when the block loads. Otherwise both signal arrays stay Nothing and
          ' the next line returns False.
-         If InitGABlock() Then moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, aiGASignalsLong, aiGASignalsShort)
+         If InitGABlock() Then
+            Dim oLock As ReaderWriterLockSlim = gcolLocks.GetOrAdd(UserAppPath & "\Strategies\" & Me.ParameterValueString(1) & ".ots", New ReaderWriterLockSlim(LockRecursionPolicy.NoRecursion))
+            If Not oLock.TryEnterWriteLock(60000) Then Throw New Exception("GARules indicator - GA analyze lock timeout.")
+            Try
+               moGABlock.Statistic = -1
+               moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, Nothing, Nothing, Nothing, Nothing, aiGASignalsLong, aiGASignalsShort)
+            Finally
+               oLock.ExitWriteLock()
+            End Try
+         End If
          If aiGASignalsLong Is Nothing OrElse aiGASignalsShort Is Nothing Then Return False
 
          ' Analyze must return at least NumRec values per side. Each Int16 signal is copied
