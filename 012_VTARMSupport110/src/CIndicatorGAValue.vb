@@ -150,6 +150,7 @@ Public Class CIndicatorGAValue
          Dim aiGASignalsShort() As Int16
          Dim iFractionUnits As Integer
          Dim udtSettings As TypeAnalyzeSettings
+         Dim oLock As ReaderWriterLockSlim
 
          ' Long and short values come back in two separate arrays.
          bSeperateArrays = True
@@ -157,23 +158,34 @@ Public Class CIndicatorGAValue
          ReDim afLongIndicator(0 To oDP.NumRec - 1)
          ReDim afShortIndicator(0 To oDP.NumRec - 1)
 
-         ' Analyze runs only when the block loads. Otherwise both arrays stay Nothing and the next
-         ' line returns False.
-         If InitGABlock() Then moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, udtSettings, Nothing, Nothing, Nothing, aiGASignalsLong, aiGASignalsShort)
-         If aiGASignalsLong Is Nothing OrElse aiGASignalsShort Is Nothing Then Return False
+         ' Analyze runs only when the block loads. Otherwise the function returns False.
+         If Not InitGABlock() Then Return False
 
-         ' Each statistic's signals arrive as Int16 values scaled by 10 to the power of its
-         ' decimal places. Unlisted statistics are used as they are.
-         Select Case moGABlock.Statistic
-            Case 0, 10
-               iFractionUnits = 3
-            Case 4, 5
-               iFractionUnits = 5
-            Case 1, 2, 3, 6, 7
-               iFractionUnits = 2
-            Case Else
-               iFractionUnits = 0
-         End Select
+         ' The block may be shared, so its settings, Analyze and the scaling below all run under
+         ' the strategy's write lock.
+         oLock = gcolLocks.GetOrAdd(UserAppPath & "\Strategies\" & Me.ParameterValueString(3) & ".ots", New ReaderWriterLockSlim(LockRecursionPolicy.NoRecursion))
+         If Not oLock.TryEnterWriteLock(60000) Then Throw New Exception("GAValue indicator - GA analyze lock timeout.")
+         Try
+            moGABlock.Statistic = Me.ParameterValue(0)
+            moGABlock.Calculation = Me.ParameterValue(1)
+            moGABlock.Analyze(oDP, oDP.Periodicity, oDP.Compression, 0, oDP.NumRec, False, udtSettings, Nothing, Nothing, Nothing, aiGASignalsLong, aiGASignalsShort)
+            If aiGASignalsLong Is Nothing OrElse aiGASignalsShort Is Nothing Then Return False
+
+            ' Each statistic's signals arrive as Int16 values scaled by 10 to the power of its
+            ' decimal places. Unlisted statistics are used as they are.
+            Select Case moGABlock.Statistic
+               Case 0, 10
+                  iFractionUnits = 3
+               Case 4, 5
+                  iFractionUnits = 5
+               Case 1, 2, 3, 6, 7
+                  iFractionUnits = 2
+               Case Else
+                  iFractionUnits = 0
+            End Select
+         Finally
+            oLock.ExitWriteLock()
+         End Try
 
          ' Analyze must return at least NumRec values per side.
          For i As Integer = 0 To oDP.NumRec - 1
@@ -227,7 +239,8 @@ Public Class CIndicatorGAValue
          ' Reload when nothing is cached or the file has been written since the cached stamp, so a
          ' retrained strategy is picked up.
          If oBlock Is Nothing OrElse dtLastWrite <> dtStrategyDate Then
-            If moGABlock IsNot Nothing Then moGABlock.Dispose()
+            ' The previous block may still be held by other indicators through the cache, so it
+            ' is not disposed here.
             moGABlock = New CBlockGASignals
             moGABlock.UniqueID = sGAName
             moGABlock.LoadSettings(sStrategyPath, "", "", "")
