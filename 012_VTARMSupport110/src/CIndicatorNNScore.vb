@@ -87,12 +87,15 @@ Public Class CIndicatorNNScore
                 ' Share Deny None keeps other connections to the strategy database open while the
                 ' table check runs.
                 Dim oDB As CADOConnection = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sStrategyFilename)
-                oDB.Open()
-                ' Either the "-L" or the "-S" Whiddenoutput table is enough to count the block as
-                ' trained.
-                sNNCCTrained = (oDB.TableExists(oTempBlock.UniqueID & "_Whiddenoutput-L") OrElse oDB.TableExists(oTempBlock.UniqueID & "_Whiddenoutput-S"))
-                oDB.Close()
-                oDB.Dispose()
+                Try
+                    oDB.Open()
+                    ' Either the "-L" or the "-S" Whiddenoutput table is enough to count the block as
+                    ' trained.
+                    sNNCCTrained = (oDB.TableExists(oTempBlock.UniqueID & "_Whiddenoutput-L") OrElse oDB.TableExists(oTempBlock.UniqueID & "_Whiddenoutput-S"))
+                    oDB.Close()
+                Finally
+                    oDB.Dispose()
+                End Try
 
                 If sNNCCTrained = False Then
                     sErrorDescription = String.Format("NN Score block not trained.")
