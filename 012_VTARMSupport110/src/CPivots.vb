@@ -23,7 +23,7 @@ Public Class CPivots
         ByVal nStart As Integer) As Boolean
 
         ' Initialize the pivot arrays.
-        For i As Integer = 1 To PivotCount - 1
+        For i As Integer = 0 To PivotCount - 1
             afHighPivot(i) = afClose(nStart)
             afLowPivot(i) = afClose(nStart)
             anLowBar(i) = nStart
@@ -162,7 +162,7 @@ Public Class CPivots
         Dim nFoundPivotBar As Integer = -1
 
         ' Scan the pivot array for pivots that match the feature prameters (prices and bar times).
-        Do While i < nPivotCount - 1 And bFound = False
+        Do While i < nPivotCount And bFound = False
             ' Search the High array for pivots.
             If afHighPivot(i) < (fLevel + fCushion) And afHighPivot(i) > (fLevel - fCushion) Then
                 ' A match is found at the High array.

@@ -117,6 +117,27 @@ Public Class PluginLoaderTests
     End Sub
 
     ''' <summary>
+    ''' The Higher Low Indicator with the same settings, on bars whose bar 2 makes no higher high, so
+    ''' it first looks for a low, with every earlier pivot at bar 2's close 10 and its high 11: low 8
+    ''' (bar 3, confirmed on bar 4) is no higher low, high 10 (bar 5, confirmed on bar 6) is 1 lower
+    ''' than 11, and low 8.5 (bar 7, confirmed on bar 8) is 0.5 higher than 8.
+    ''' </summary>
+    <Fact>
+    Public Sub TheHigherLowIndicatorTakesNoFirstLowForAHigherOne()
+        Dim oIndicator As CIndicatorBase = moLib.CreateIndicatorObjectByName("Higher Low Indicator")
+        Dim afSettings() As Single = {0, 2, 0, 40, 0}
+        For i As Integer = 0 To 4
+            oIndicator.ParameterValue(i) = afSettings(i)
+        Next
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing, bSeparate As Boolean
+        Assert.True(oIndicator.GetEntryFilterData(Series(Bar(10, 11, 9, 10), Bar(10, 11, 9, 10), Bar(10, 11, 9, 10), Bar(10, 10.5, 8, 8.5), Bar(8.5, 9.5, 8.2, 9),
+                                                         Bar(9, 10, 8.9, 9.8), Bar(9.8, 9.9, 9, 9.2), Bar(9.2, 9.4, 8.5, 8.8), Bar(8.8, 9.6, 8.8, 9.5)),
+                                                  New VTIndi110.CIndicatorLib, afLong, afShort, bSeparate))
+        Assert.Equal(New Single() {0, 0, 0, 0, 0, 0, 0, 0, 0.5}, afLong)
+        Assert.Equal(New Single() {0, 0, 0, 0, 0, 0, -1, 0, 0}, afShort)
+    End Sub
+
+    ''' <summary>
     ''' 012's Wicks system at its defaults (wick 2, body 0.1): bar 1's lower wick (2) is twice its
     ''' body (1) and its close is 0.2 under the high, within a tenth of the range 3.2: long. Bar 2 is
     ''' its mirror: short. Bar 0 closes 0.5 under its high, more than 0.2: nothing.
