@@ -440,10 +440,10 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
             While bActive = True And lEntryRec > 0
                 lBarCount = 0
 
-                ' When parameter 3 is set, the first trade that lasts longer than it ends the
-                ' plotting loop, so later trades are not drawn.
+                ' When parameter 3 is set, a trade that lasts longer than it is drawn only up to
+                ' that many bars after entry, matching the scan limit in CalculateExit.
                 If mafParamValue(3) > 0 Then
-                    If lExitRec > lEntryRec + mafParamValue(3) Then Exit While
+                    If lExitRec > lEntryRec + mafParamValue(3) Then lExitRec = lEntryRec + CInt(mafParamValue(3))
                 End If
 
 
