@@ -157,12 +157,12 @@ Public Class CSystemMarketTiming
             Exit Sub
 
         '...sliding window analysis:
-        For lRecNum = Math.Max(nStartRec, nStdDevPeriod) To nEndRec
+        For lRecNum = Math.Max(nStartRec, Math.Max(nStdDevPeriod, nPeriods)) To nEndRec
             '...calculate the band:
             fTopLine(lRecNum) = fSMA(lRecNum) + fStdDev(lRecNum) * fBandwidth
             ' Example: SMA 50, deviation 2 and bandwidth 1.5 give a top line of 53 and a bottom
-            ' line of 47. Records before 28 keep 0 in both lines, yet they are still plotted from
-            ' nStartRec.
+            ' line of 47. Records before the first tested one keep 0 in both lines, yet they are
+            ' still plotted from nStartRec.
             fBottomLine(lRecNum) = fSMA(lRecNum) - fStdDev(lRecNum) * fBandwidth
 
             '...test for signals:
