@@ -107,7 +107,7 @@ Public Class CSystemWIKS
                     (fClose(nRec) - fLow(nRec)) >= ((fOpen(nRec) - fClose(nRec)) * fWick) And _
                     (fHigh(nRec) - fClose(nRec)) <= ((fHigh(nRec) - fLow(nRec)) * fBody)) Or _
                 ((fClose(nRec) = fOpen(nRec)) And (fClose(nRec) <> fHigh(nRec)) And _
-                    (fHigh(nRec) - fLow(nRec)) >= ((fHigh(nRec) - fClose(nRec)) * fWick) And _
+                    (fClose(nRec) - fLow(nRec)) >= ((fHigh(nRec) - fClose(nRec)) * fWick) And _
                     (fHigh(nRec) - fClose(nRec)) <= ((fHigh(nRec) - fLow(nRec)) * fBody)) _
                     Then
                 ' Bullish when the lower wick is at least fWick times the body and the
