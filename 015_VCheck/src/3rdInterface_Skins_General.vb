@@ -67,6 +67,8 @@ Public Class CBusy
                     mfrmMouseForm.MousePointer = .nMousePointer
                 End If
                 If .nMousePointer = enuMousePointers.enuCustom AndAlso mfrmMouseForm.MouseIcon IsNot .icMouseIcon Then
+                    ' UPDATE THE APPLICATION MOUSE ICON.
+                    mfrmMouseForm.MouseIcon = COleConvertor.IPictureDispFromCursor(.icMouseIcon)
                 End If
             End If
 
