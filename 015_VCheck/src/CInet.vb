@@ -17,6 +17,7 @@ Public Class CInet
 		Private moWebRequest As WebRequest = Nothing
 		Private moWebResponse As WebResponse
 		Private moResponseStream As Stream = Nothing
+		Private moDecoder As System.Text.Decoder = Encoding.UTF8.GetDecoder()
 
 		Public Sub New()
 			moRequestData = New StringBuilder("")
@@ -78,6 +79,12 @@ Public Class CInet
 				Return 0
 			End Get
 		End Property
+
+		Public ReadOnly Property TextDecoder() As System.Text.Decoder
+			Get
+				Return Me.moDecoder
+			End Get
+		End Property
 	End Class
 
 	Public Event StatusUpdate(sMsg As String)
@@ -87,6 +94,7 @@ Public Class CInet
 	Private mcolParamValues As Collections.Specialized.NameValueCollection
 	Private moResetEvent As ManualResetEvent
 	Private mbErrorsOccurred As Boolean
+	Private mbReadError As Boolean
 	Private mnTimeout As Integer
 	Private mbEncoding As Boolean
 	Private mbDisableDSLCertificate As Boolean
@@ -121,6 +129,7 @@ Public Class CInet
 			dNow = Now()
 			nTimeout = Math.Max(Me.mnTimeout, gnInternetTimeout)
 			msResponse = Nothing
+			mbReadError = False
 			AddHandler wc.DownloadStringCompleted, AddressOf DownloadStringAsyncCallback
 			If mbDisableDSLCertificate Then
 				ServicePointManager.ServerCertificateValidationCallback = sslFailureCallback
@@ -135,7 +144,7 @@ Public Class CInet
 							wc.CancelAsync()
 						End If
 					Loop
-					bError = False
+					bError = mbReadError
 				Catch ex As Exception
 					Log("ReadURL failed: " + ex.Message + vbCrLf + "Error URL=" + sURL)
 					bError = True
@@ -164,6 +173,8 @@ Public Class CInet
 				Return
 			End If
 			If (e.Error IsNot Nothing) Then
+				mbReadError = True
+				mbErrorsOccurred = True
 				msResponse = ""
 				Return
 			End If
@@ -301,7 +312,7 @@ Public Class CInet
 				msResponse = ""
 				mbErrorsOccurred = True
 				If Not TypeOf ex Is WebException Then
-					Throw ex
+					Log("GetResponseCallback failed: " + ex.Message)
 				End If
 			End Try
 		Finally
@@ -321,12 +332,16 @@ Public Class CInet
 				Dim nCount As Integer = oStream.EndRead(oResult)
 
 				If (nCount > 0) Then
-					oState.RequestData.Append(Encoding.ASCII.GetString(oState.ReadBuffer, 0, nCount))
+					Dim achChars(oState.TextDecoder.GetCharCount(oState.ReadBuffer, 0, nCount) - 1) As Char
+					oState.TextDecoder.GetChars(oState.ReadBuffer, 0, nCount, achChars, 0)
+					oState.RequestData.Append(achChars)
 
 					Dim oAsyncRead As IAsyncResult = oStream.BeginRead(oState.ReadBuffer, oState.Offset, oState.BufferSize, New AsyncCallback(AddressOf ReadResponseCallback), oState)
 				Else
-					If (oState.RequestData.Length > 1) Then
+					If (oState.RequestData.Length > 0) Then
 						msResponse = oState.RequestData.ToString()
+					Else
+						msResponse = ""
 					End If
 
 					oStream.Close()
@@ -335,7 +350,7 @@ Public Class CInet
 				msResponse = ""
 				mbErrorsOccurred = True
 				If Not TypeOf ex Is WebException Then
-					Throw ex
+					Log("ReadResponseCallback failed: " + ex.Message)
 				End If
 			End Try
 		Finally
@@ -471,7 +486,7 @@ Public Class CInet
 			Dim lFileSize As Long = 0
 			Dim oWebRequest As WebRequest = WebRequest.Create(sURL)
 			oWebRequest.Method = "HEAD"
-			oWebRequest.Timeout = nTimeout * 5000
+			oWebRequest.Timeout = nTimeout * 1000
 
 			Dim oWebResponse As WebResponse = oWebRequest.GetResponse()
 			Try

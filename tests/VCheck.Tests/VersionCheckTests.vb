@@ -192,4 +192,27 @@ Public Class VersionCheckTests
             oListener.Close()
         End Try
     End Sub
+
+    ''' <summary>A log server that answers with an empty body ends the post, which then returns "".</summary>
+    <Fact>
+    Public Sub PostEndsWhenTheServerAnswersNothing()
+        Dim oListener As New HttpListener()
+        Dim nPort As Integer = 20000 + New Random().Next(20000)
+        oListener.Prefixes.Add("http://localhost:" & nPort & "/")
+        oListener.Start()
+        Dim oServer As New Thread(Sub() oListener.GetContext().Response.Close())
+        oServer.Start()
+        Dim sResult As String = Nothing
+        Dim oPost As New Thread(Sub()
+                                    Dim oInet As New VelnoMex.CInet(10, False)
+                                    sResult = oInet.PostData("http://localhost:" & nPort & "/bin_Logging/vchecklog.asp", New Collections.Specialized.NameValueCollection From {{"LogFile", "[CustNum:12345]"}})
+                                End Sub) With {.IsBackground = True}
+        oPost.Start()
+        Try
+            Assert.True(oPost.Join(20000), "PostData still waits for the answer")
+            Assert.Equal("", sResult)
+        Finally
+            oListener.Close()
+        End Try
+    End Sub
 End Class
