@@ -48,6 +48,7 @@ Public Class frmMain
             cmdSend.Enabled = False
             cmdClose.Enabled = False
             frmSend.ShowDialog()
+            frmSend.Dispose()
             cmdSend.Enabled = True
             cmdClose.Enabled = True
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErrNatStack)
