@@ -1184,7 +1184,7 @@ Public Module modAppUtils
     ''' An entry ending in "?" stands for its stem followed by a single digit from 1 to 9; other
     ''' entries match as written.
     ''' </summary>
-    Private masInvalidFileName() As String = New String() {"NUL", "LPT?", "COM?"}
+    Private masInvalidFileName() As String = New String() {"CON", "PRN", "AUX", "NUL", "LPT?", "COM?"}
 
     ''  checks if the string passed is a reserved file system name.
     ''  also prepends an '_' if the string matches any forbidden values
@@ -1768,6 +1768,7 @@ Public Module modAppUtils
                 InstallPath = ""
             Else
                 sPath = oReg.GetValue("Path", "")
+                oReg.Close()
                 If sPath.Length > 0 Then
                     ' The folder counts only if it actually holds sProduct.exe. Otherwise, and
                     ' also when the key or its Path value is missing, the result is an empty
@@ -2076,7 +2077,11 @@ Public Module modAppUtils
                 Return String.Empty
             End If
 
-            Return DirectCast(regkey.GetValue("Path"), String)
+            Try
+                Return DirectCast(regkey.GetValue("Path"), String)
+            Finally
+                regkey.Close()
+            End Try
         Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFullPath)
 
             LogError(ex, Err.Number, Err.Description,
@@ -2234,6 +2239,7 @@ Public Module modAppUtils
                 Return DisposeTimer
             End If
 
+            wait.Close()
             DisposeTimer = True
         Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFullPath)
 
