@@ -975,7 +975,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
             If rsSource.Fields(sSourceField).Type = DAO.DataTypeEnum.dbText Then
                 Dim s As String
                 If rsSource.Fields(sSourceField).Size > rsDest.Fields(sDestField).Size Then
-                    s = CType(ScreenForNull(Left(CStr(rsSource.Fields(sSourceField).Value), rsDest.Fields(sDestField).Size), ""), String)
+                    s = CType(ScreenForNull(Left(CStr(ScreenForNull(rsSource.Fields(sSourceField).Value, "")), rsDest.Fields(sDestField).Size), ""), String)
                 Else
                     s = CType(ScreenForNull(rsSource.Fields(sSourceField).Value, ""), String)
                 End If
@@ -1214,7 +1214,8 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
         Dim sNativeStack As String = String.Empty
         Try
             rs = db.OpenRecordset("Version")
-            Return CType(ScreenForNull(rs.Fields("Number").Value, ""), String)
+            GetVersionNumber = CType(ScreenForNull(rs.Fields("Number").Value, ""), String)
+            rs.Close()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace() & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1232,6 +1233,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
             rs.Edit()
             rs.Fields("Number").Value = sVersion
             rs.Update()
+            rs.Close()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace() & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
@@ -1246,7 +1248,8 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
             ' the table or field is absent or the value is Null.
             If DAOFieldExists(db, "Version", "Content") Then
                 rs = db.OpenRecordset("Version")
-                Return CType(ScreenForNull(rs.Fields("Content").Value, 0), Integer)
+                GetContentNumber = CType(ScreenForNull(rs.Fields("Content").Value, 0), Integer)
+                rs.Close()
             Else
                 Return 0
             End If
