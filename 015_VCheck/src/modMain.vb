@@ -139,6 +139,7 @@ Public Module modMain
                 ' GetValue returns an Object, and Option Strict Off converts it to String. A
                 ' missing value yields Nothing rather than "not found".
                 ReadRegistry = rkRegKey.GetValue(sKey)
+                rkRegKey.Close()
             End If
 
         Catch excep As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeEI)
@@ -199,7 +200,7 @@ Public Module modMain
                     ' A value name of Nothing reads the key's default (unnamed) value, which is
                     ' expected to hold a file path for FileVersionInfo.
                     sRegVersion = ReadRegistry(sRegValue, sSubKey, Nothing)
-                    If sRegVersion = "not found" Then
+                    If sRegVersion = "not found" OrElse String.IsNullOrEmpty(sRegVersion) Then
                         sVersion = "N/A"
                     Else
                         sVersion = FileVersionInfo.GetVersionInfo(sRegVersion).FileMajorPart & "." & FileVersionInfo.GetVersionInfo(sRegVersion).FileMinorPart & "." & FileVersionInfo.GetVersionInfo(sRegVersion).FileBuildPart & "." & FileVersionInfo.GetVersionInfo(sRegVersion).FilePrivatePart
@@ -207,6 +208,7 @@ Public Module modMain
                     eLog("Registry key " & sRegKey)
                     eLog(vbTab & vbTab & sRegVersion & " = " & sVersion)
                 Else
+                    sRegVersion = ReadRegistry(sRegValue, sSubKey, Nothing)
                     eLog(sRegKey)
                     eLog(vbTab & vbTab & sRegVersion)
                 End If
@@ -338,6 +340,7 @@ Public Module modMain
                     End If
                 Else
                     sFileVers = "N/A"
+                    sDotNet = ""
                 End If
 
                 If sFileVers <> "N/A" Then

@@ -193,6 +193,31 @@ Public Class VersionCheckTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The REG section: each key's default value is logged as an entry and, with the version of the
+    ''' file it names, as a version.
+    ''' </summary>
+    <Fact>
+    Public Sub RegistryKeysAreLoggedWithTheirValuesAndVersions()
+        Dim sAppPaths As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\"
+        Dim sProductPath As String = Path.Combine(msDir, msProduct)
+        Using oKey As RegistryKey = Registry.LocalMachine.OpenSubKey(sAppPaths & msProduct, True)
+            oKey.SetValue("", sProductPath)
+        End Using
+        File.AppendAllText(Path.Combine(msDir, "Database", "vtcln.ini"), vbCrLf & "[REG]" & vbCrLf &
+                           "Product=HKEY_LOCAL_MACHINE\" & sAppPaths & msProduct & "\" & vbCrLf)
+        Dim oForm As VCheck.frmMain = LoadedForm()
+        Try
+            Dim sLog As String = LogText
+            Dim sKey As String = Text.RegularExpressions.Regex.Escape("HKEY_LOCAL_MACHINE\" & sAppPaths & msProduct & "\")
+            Dim sValue As String = Text.RegularExpressions.Regex.Escape(sProductPath)
+            Assert.Matches("(?m)^" & sKey & "\r?\n\t\t" & sValue & "\r?$", sLog)
+            Assert.Matches("Registry key " & sKey & "\r?\n\t\t" & sValue & " = 11\.0\.0\.0", sLog)
+        Finally
+            oForm.Close()
+        End Try
+    End Sub
+
     ''' <summary>A log server that answers with an empty body ends the post, which then returns "".</summary>
     <Fact>
     Public Sub PostEndsWhenTheServerAnswersNothing()
