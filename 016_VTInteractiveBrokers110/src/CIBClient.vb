@@ -719,7 +719,7 @@ Public Class CIBClient
             Return False
         End If
 
-        Return True
+        Return bSuccess
     End Function
 
     Public Function CloseSubPosition(ByVal oSubPosition As VT.IPosition, ByRef sError As String) As Boolean Implements VT.IBrokerClient.CloseSubPosition
@@ -955,7 +955,7 @@ Public Class CIBClient
 
         sError = VT.TL("Resetting an account is not supported in Interactive Brokers!")
 
-        Return True
+        Return False
     End Function
 
     Private Function CIBClient_SetDefaultAccount(ByVal sAccountName As String) As Boolean Implements VT.IBrokerClient.SetDefaultAccount
@@ -1219,7 +1219,14 @@ Public Class CIBClient
 
                     ' Wait for leg contract IDs to be populated.
                     '
-                    If Not WaitLegIDsReceived(TimeSpan.FromSeconds(mnTimeout), sOrderToken) Then Return False
+                    If Not WaitLegIDsReceived(TimeSpan.FromSeconds(mnTimeout), sOrderToken) Then
+                        manLegContractID = Nothing
+                        If Not oOrderDetails.bPctChange Then
+                            mcolOpenOrders.RemoveOrder(oOTOrder.OrderNumber)
+                            UpdatePositionOnCancel(oOTOrder)
+                        End If
+                        Return False
+                    End If
 
                     ' Reached only when every leg has a non-zero contract ID. A timeout returns
                     ' False with its message in sOrderToken.
@@ -1427,9 +1434,19 @@ Public Class CIBClient
 
         oContract.m_secType = CIBUtils.DalrizaSecurityTypeToIB(oOTOrder.SymbolType)
         oContract.m_exchange = oOTOrder.Route
-        oContract.m_strike = 0
-        oContract.m_right = ""
-        oContract.m_multiplier = "1"
+        If oOTOrder.SymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
+            oContract = CreateIBContract(oOTOrder.UnderlyerSymbol, _
+                            oOTOrder.UnderlyerCountry, _
+                            oOTOrder.UnderlyerExchange, _
+                            oOTOrder.UnderlyerSymbolType, _
+                            oOTOrder.SymbolType, _
+                            oOTOrder.Route, _
+                            oOTOrder.OptionContract)
+        Else
+            oContract.m_strike = 0
+            oContract.m_right = ""
+            oContract.m_multiplier = "1"
+        End If
 
         ' Action, time in force and quantity stay those of the stored order; type, prices and
         ' trigger come from oOrderDetails. The local order is not changed here, and OpenOrder
