@@ -331,7 +331,7 @@ Friend Class CIBUtils
             If sQuoteCode IsNot Nothing AndAlso sViewSymbol IsNot Nothing Then
                 'Reassignment is safe, as we use the passed in IB symbol throughout the importer
                 'even though we stuff it to find field contents only in the above code segment.
-                dtExpiration = Date.ParseExact(sIBExpiry, "yyyyMMdd", New CultureInfo("en-US").DateTimeFormat)
+                dtExpiration = Date.ParseExact(sIBExpiry, New String() {"yyyyMMdd", "yyyyMM"}, New CultureInfo("en-US").DateTimeFormat, DateTimeStyles.None)
 
                 ' oTP stays Nothing when no trade period manager exists, and is passed on as
                 ' Nothing.
