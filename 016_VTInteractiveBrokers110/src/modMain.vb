@@ -14,6 +14,6 @@ Module modMain
     ' so we globally have a known instance of the US culture, independently of the regional settings
     ' (which might be something other than country English national language, e.g. "German")
     ' as required.
-    Friend ReadOnly goUSCulture As New System.Globalization.CultureInfo("en-US")
+    Friend ReadOnly goUSCulture As New System.Globalization.CultureInfo("en-US", False)
 
 End Module
