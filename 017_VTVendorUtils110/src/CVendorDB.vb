@@ -619,7 +619,7 @@ Public Class CVendorDB
 
         sSymbol = sVendorSymbol
         nPos = sFormat.IndexOf("%C")
-        If nPos < 0 Then
+        If nPos < 2 Then
             Return False
         End If
         ' The separator is the text between a leading two-character base token and "%C", so the
@@ -1123,7 +1123,7 @@ Public Class CVendorDB
                     sContributor = "T"
             End Select
 
-            If sContributor.ToUpper = "B" OrElse sContributor = "T" OrElse (sContributor = "" And (sDefaultContributor = "B" Or sDefaultContributor = "T")) Then
+            If sContributor.ToUpper = "B" OrElse sContributor.ToUpper = "T" OrElse (sContributor = "" And (sDefaultContributor = "B" Or sDefaultContributor = "T")) Then
                 sVendorformat = "%C%B%F"
             End If
         End If
