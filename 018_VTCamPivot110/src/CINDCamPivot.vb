@@ -74,16 +74,17 @@ Public Class CindCamPivot
             Dim nThisOpen As Integer
             Dim nNextOpen As Integer
 
-            ' Bounds of 5000 hold 5001 lines. Level 0 can add ten lines per session, which is room
-            ' for about 500 sessions.
-            Dim afLineArray(,) As Single = New Single(5000, 1) {}
-            Dim afValueArray(,) As Single = New Single(5000, 1) {}
-            Dim anBarArray(5000) As Integer
-            Dim anInfoArray(5000) As Integer
-            Dim ans_InfoArray(5000) As Short
-            Dim anColorArray(5000) As Integer
-            Dim alnStyle(5000) As ZenveLor.enuLineStyle
-            Dim ans_WidthArray(5000) As Short
+            ' Level 0 can add ten lines per session, and there are at most NumRec + 1 sessions,
+            ' so the bound is sized from the data and is never below 5000.
+            Dim nMaxLine As Integer = System.Math.Max(5000, 10 * (oDP.NumRec + 1))
+            Dim afLineArray(,) As Single = New Single(nMaxLine, 1) {}
+            Dim afValueArray(,) As Single = New Single(nMaxLine, 1) {}
+            Dim anBarArray(nMaxLine) As Integer
+            Dim anInfoArray(nMaxLine) As Integer
+            Dim ans_InfoArray(nMaxLine) As Short
+            Dim anColorArray(nMaxLine) As Integer
+            Dim alnStyle(nMaxLine) As ZenveLor.enuLineStyle
+            Dim ans_WidthArray(nMaxLine) As Short
 
             Dim fR1 As Single
             Dim fR2 As Single
@@ -147,8 +148,8 @@ Public Class CindCamPivot
                                 afValueArray(nNumLines, 1) = fR4
                                 anBarArray(nNumLines) = 0
                                 anInfoArray(nNumLines) = 2
-                                ' The line's own index is its info value. The arrays cap nNumLines
-                                ' at 5001, so CShort cannot overflow.
+                                ' The line's own index is its info value. CShort holds indexes up
+                                ' to 32767.
                                 ans_InfoArray(nNumLines) = CShort(nNumLines)
                                 anColorArray(nNumLines) = manLineColor(0)
                                 alnStyle(nNumLines) = LineStyle(0)
