@@ -369,6 +369,10 @@ Public Class CMatrix
 				dtMat.Dispose()
 				dtMat = Nothing
 			Catch
+				ResetMatrix()
+				oConn.Close()
+				oConn.Dispose()
+				Return False
 			End Try
 			oConn.Close()
 			oConn.Dispose()
@@ -504,6 +508,8 @@ Public Class CMatrix
 					dtStat = Nothing
 				End If
 			Catch
+				bResult = False
+				ResetMatrix()
 			End Try
 			oConn.Close()
 			oConn.Dispose()
@@ -742,9 +748,9 @@ Public Class CMatrix
 				' Each input adds its bin range; infinite bounds are left out. The condition
 				' must match the given flag, where -1 is True in Access.
 				If fLowerBound > Single.NegativeInfinity Then _
-					sSQL &= "(Input" & (nInput + 1).ToString & " > " & fLowerBound.ToString & ") AND "
+					sSQL &= "(Input" & (nInput + 1).ToString & " > " & modDBUtils.NumericToUS(fLowerBound) & ") AND "
 				If fHigherBound < Single.PositiveInfinity Then _
-					sSQL &= "(Input" & (nInput + 1).ToString & " <= " & fHigherBound.ToString & ") AND "
+					sSQL &= "(Input" & (nInput + 1).ToString & " <= " & modDBUtils.NumericToUS(fHigherBound) & ") AND "
 				sSQL &= "(Condition" & (nInput + 1).ToString & " = " & CType(IIf(abValues(nInput), -1, 0), String) & ") AND "
 			Next nInput
 			' Removes the trailing " AND ", which is five characters long.
@@ -792,10 +798,10 @@ Public Class CMatrix
 				fHigherBound = mafGrid(nInputIndex, nBinIndex)
 			End If
 			sSql = "SELECT Symbol, [Date], TargetDate, Target FROM [" & sTable & "] WHERE "
-			If fLowerBound > Single.NegativeInfinity Then sSql &= "Input" & (nInputIndex + 1).ToString & " > " & fLowerBound.ToString & " And "
+			If fLowerBound > Single.NegativeInfinity Then sSql &= "Input" & (nInputIndex + 1).ToString & " > " & modDBUtils.NumericToUS(fLowerBound) & " And "
 			' The upper bound is only added when it is above the lower bound, so a bin with
 			' equal cut points filters on the lower bound alone.
-			If fHigherBound < Single.PositiveInfinity AndAlso fHigherBound > fLowerBound Then sSql &= "Input" & (nInputIndex + 1).ToString & " <= " & fHigherBound.ToString & " And "
+			If fHigherBound < Single.PositiveInfinity AndAlso fHigherBound > fLowerBound Then sSql &= "Input" & (nInputIndex + 1).ToString & " <= " & modDBUtils.NumericToUS(fHigherBound) & " And "
 			' Only rows whose condition for this input is set belong to a bin.
 			sSql &= "Condition" & (nInputIndex + 1).ToString & " = -1"
 			dssData = oConn.GetDataSet(sSql, "[" & sTable & "]")
@@ -1059,7 +1065,7 @@ Public Class CMatrix
 			For lCount = 0 To GRID_POINTS
 				sValues = modDBUtils.NumericToUS(lCount) & ", " & AddNecessaryFields(sSymbol)
 				sInsert = "INSERT INTO [" & sTable
-				sInsert &= "] VALUES(" & sValues & mafOutputGrid(lCount) & ")"
+				sInsert &= "] VALUES(" & sValues & modDBUtils.NumericToUS(mafOutputGrid(lCount)) & ")"
 				oConn.ExecuteNonQuery(sInsert)
 			Next lCount
 		End If
@@ -1086,13 +1092,13 @@ Public Class CMatrix
 			For lCount = 0 To manBins(lVariable) - 1
 				sValues = modDBUtils.NumericToUS(lCount + 1) & ", " & AddNecessaryFields(sSymbol)
 				With matVariableStats(lVariable)
-					sValues &= .afAvg(lCount) & ", " & _
-						.afMax(lCount) & ", " & _
-						.afMin(lCount) & ", " & _
-						.afMedian(lCount) & ", " & _
-						.afQuartileDown(lCount) & ", " & _
-						.afQuartileUp(lCount) & ", " & _
-						.afStDev(lCount) & ", " & _
+					sValues &= modDBUtils.NumericToUS(.afAvg(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afMax(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afMin(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afMedian(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afQuartileDown(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afQuartileUp(lCount)) & ", " & _
+						modDBUtils.NumericToUS(.afStDev(lCount)) & ", " & _
 						.anSamples(lCount)
 					sInsert = "INSERT INTO [" & sTable
 					sInsert &= "] VALUES(" & sValues & ")"
@@ -1319,7 +1325,11 @@ Public Class CMatrix
 
 		sTable = CType(IIf(bLong, sUniqueID & LONG_INFO_TABLE, sUniqueID & SHORT_INFO_TABLE), String)
 		oConn.Open()
-		If Not oConn.TableExists(sTable) Then Return ""
+		If Not oConn.TableExists(sTable) Then
+			oConn.Close()
+			oConn.Dispose()
+			Return ""
+		End If
 		oConn.Close()
 
 		GetFinalCertainty(sPath, sUniqueID, bLong, sSymbol, nIterations, fFinalCertainty)
@@ -1488,7 +1498,11 @@ Public Class CMatrix
 		sSQL = "SELECT * FROM [" & sTable & "] WHERE Bin = 1"
 		If Not mbGlobal Then sSQL &= " ORDER BY Symbol ASC"
 		dtData = oConn.GetDataTable(sSQL, sTable)
-		If dtData Is Nothing Then Exit Sub
+		If dtData Is Nothing Then
+			oConn.Close()
+			oConn.Dispose()
+			Exit Sub
+		End If
 		For nCount = 0 To dtData.Rows.Count - 1
 			sSymbol = CType(dtData.Rows(nCount)("Symbol"), String)
 			If asSymbols Is Nothing OrElse Array.IndexOf(asSymbols, sSymbol) < 0 Then
@@ -1523,13 +1537,11 @@ Public Class CMatrix
 					' the count.
 					ReDim afCertaintyLong(nLongIterations)
 					GetInfo(sPath, sUniqueID, True, sSymbol, afCertaintyLong)
-					ReDim Preserve afCertaintyLong(nLongIterations - 1)
 				End If
 				nShortIterations = GetNoOfIterations(sPath, sUniqueID, False, sSymbol)
 				If nShortIterations > 1 Then
 					ReDim afCertaintyShort(nShortIterations)
 					GetInfo(sPath, sUniqueID, False, sSymbol, afCertaintyShort)
-					ReDim Preserve afCertaintyShort(nShortIterations - 1)
 				End If
 			Else
 				nLongIterations = 0
@@ -1567,6 +1579,8 @@ Public Class CMatrix
 				sSQL &= " ORDER BY Epoch ASC"
 				dtSignals = oConn.GetDataTable(sSQL, sTable)
 				If dtSignals Is Nothing Then
+					oConn.Close()
+					oConn.Dispose()
 					Return 0
 				Else
 					' Ascending order leaves the highest epoch in nIterations. A missing table
@@ -1608,7 +1622,11 @@ Public Class CMatrix
 			sSQL &= AddWhereStatement(sSymbol)
 			sSQL &= " ORDER BY Epoch ASC"
 			dtSignals = oConn.GetDataTable(sSQL, sTable)
-			If dtSignals Is Nothing Then Exit Sub
+			If dtSignals Is Nothing Then
+				oConn.Close()
+				oConn.Dispose()
+				Exit Sub
+			End If
 			For nRow = 0 To dtSignals.Rows.Count - 1
 				' The caller sizes the array, and index 0 stays unused.
 				afError(nRow + 1) = CType(dtSignals.Rows(nRow)("Certainty"), Single)
@@ -1922,7 +1940,7 @@ Public Class CMatrix
 				Next nInput
 			Next nPair
 			' Randomly select data points in the population and change them to random values.
-			For nPair = mnSurvivors To mnPopulation - 1
+			For nPair = mnSurvivors To mnPopulation + mnSurvivors - 1
 				' mnMutationRate is a percentage. A rate of 5 mutates about 5% of the eligible
 				' individuals, each at one coefficient. Survivor slots are never mutated.
 				If mnMutationRate > Rnd() * 100 Then
@@ -2500,10 +2518,10 @@ PickSample:
 		' Equal bounds come from binary and ternary bins and select an exact input value.
 		' Infinite bounds are left out of the query.
 		If fBinLow = fBinHigh Then
-			sSql &= " AND Input" & CType(nVariable, String) & " = " & CType(fBinHigh, String)
+			sSql &= " AND Input" & CType(nVariable, String) & " = " & modDBUtils.NumericToUS(fBinHigh)
 		Else
-			If Not Single.IsNegativeInfinity(fBinLow) Then sSql &= " AND Input" & CType(nVariable, String) & " > " & CType(fBinLow, String)
-			If Not Single.IsPositiveInfinity(fBinHigh) Then sSql &= " AND Input" & CType(nVariable, String) & " <= " & CType(fBinHigh, String)
+			If Not Single.IsNegativeInfinity(fBinLow) Then sSql &= " AND Input" & CType(nVariable, String) & " > " & modDBUtils.NumericToUS(fBinLow)
+			If Not Single.IsPositiveInfinity(fBinHigh) Then sSql &= " AND Input" & CType(nVariable, String) & " <= " & modDBUtils.NumericToUS(fBinHigh)
 		End If
 		sSql &= " AND Condition" & CType(nVariable, String) & " = True"
 		sSql &= " ORDER BY Target ASC"

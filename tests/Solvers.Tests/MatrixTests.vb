@@ -92,4 +92,48 @@ Public Class MatrixTests
         Assert.True(fHigh > fLow + 20, "high " & fHigh & ", low " & fLow)
     End Sub
 
+    ''' <summary>
+    ''' Under a culture whose decimal separator is a comma, the grids and statistics mined from
+    ''' fractional samples are stored and load back whole: 101 output grid points, four bins of
+    ''' statistics for each input.
+    ''' </summary>
+    <Fact>
+    Public Sub MinedTablesAreStoredUnderACommaCulture()
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim sPath As String = NewStrategy()
+            Dim oRandom As New Random(11)
+            Dim afInputs(1, 199) As Single
+            Dim afTarget(199) As Single
+            For nRec As Integer = 0 To 199
+                afInputs(0, nRec) = CSng(oRandom.NextDouble())
+                afInputs(1, nRec) = CSng(oRandom.NextDouble())
+                afTarget(nRec) = CSng(afInputs(0, nRec) * 10 - 5.25)
+            Next
+            StoreSamples(sPath, afInputs, afTarget)
+            Dim anTypes() As Integer = {3, 3}
+
+            Dim oRun As New frmMatrixRun
+            oRun.Show()
+            oRun.Run(ID, Nothing, NewMatrix(sPath, 2), Nothing, anTypes, anTypes, True)
+            oRun.Dispose()
+
+            Dim oMatrix As CMatrix = NewMatrix(sPath, 2)
+            Dim dtMatrix, dtGrid, dtOutput, dtInfo As DataTable
+            Dim adtStats() As DataTable = Nothing
+            Using oConn As New VelnoMex.CADOConnection(JET & sPath)
+                oConn.Open()
+                Assert.True(oMatrix.LoadDataTables(oConn, True, ID, dtMatrix, dtGrid, dtOutput, dtInfo, adtStats))
+            End Using
+            Assert.Equal(101, dtOutput.Rows.Count)
+            Assert.Equal(2, adtStats.Length)
+            Assert.Equal(4, adtStats(0).Rows.Count)
+            Assert.Equal(4, adtStats(1).Rows.Count)
+            Assert.True(oMatrix.LoadMatrix(dtMatrix, dtGrid, dtOutput, Nothing, anTypes))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+    End Sub
+
 End Class
