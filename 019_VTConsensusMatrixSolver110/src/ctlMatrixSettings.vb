@@ -371,7 +371,7 @@ Public Class ctlMatrixSettings
     ''' Search and convergence values mark the settings changed without asking for new samples or
     ''' mining.
     ''' </summary>
-    Private Sub DirtyEvent(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSurvivors.TextChanged, txtPopulation.TextChanged, txtIterations.TextChanged, txtConvergence.TextChanged, txtWarmup.TextChanged
+    Private Sub DirtyEvent(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSurvivors.TextChanged, txtPopulation.TextChanged, txtMutation.TextChanged, txtIterations.TextChanged, txtConvergence.TextChanged, txtWarmup.TextChanged
         Dim sMsg As String = String.Empty
         Try
             mbDirty = True
@@ -441,8 +441,8 @@ Public Class ctlMatrixSettings
         Try
             ' While mining only, the search and convergence groups are disabled. This also runs
             ' when DisplaySettings sets the checkbox.
-            fraSearchSettings.Enabled = Not (chkDataMining.Checked)
-            fraConvergenceSettings.Enabled = Not (chkDataMining.Checked)
+            fraSearchSettings.Enabled = mbEditable AndAlso Not (chkDataMining.Checked)
+            fraConvergenceSettings.Enabled = mbEditable AndAlso Not (chkDataMining.Checked)
             mbDirty = True
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
