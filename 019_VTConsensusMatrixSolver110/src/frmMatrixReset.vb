@@ -76,7 +76,7 @@ Const PROC_NAME As String = "cmdOK_Click"
                 sMessage2 = sMessage2 & TL("data samples")
             End If
 
-            sMessage = TL("You are about to delete the " & sMessage2 & TL(". Are you sure?"))
+            sMessage = TL("You are about to delete the ") & sMessage2 & TL(". Are you sure?")
 
             ' If the user answers No, the dialog stays open so the choices can be changed.
             If MsgBox(sMessage, MsgBoxStyle.YesNo, TL("Reset")) = MsgBoxResult.Yes Then
