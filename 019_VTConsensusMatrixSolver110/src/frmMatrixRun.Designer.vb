@@ -15,7 +15,7 @@ Partial Class frmMatrixRun
             End If
         End If
         MyBase.Dispose(disposing)
-        sbMainStatus.Dispose()
+        If disposing Then sbMainStatus.Dispose()
     End Sub
     Public WithEvents cmdReset As System.Windows.Forms.Button
     Public WithEvents fraCertaintyResults As System.Windows.Forms.GroupBox
