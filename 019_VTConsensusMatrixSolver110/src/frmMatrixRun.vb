@@ -190,7 +190,7 @@ Public Class frmMatrixRun
         Try
             ' Data mining runs show no certainty curve, so the frame is hidden and the window
             ' shrinks by its height.
-            If oLongMatrix.DataMining Then
+            If Not oLongMatrix Is Nothing AndAlso oLongMatrix.DataMining Then
                 fraCertaintyResults.Visible = False
                 Me.Height = Me.Height - fraCertaintyResults.Height
             End If
