@@ -492,6 +492,7 @@ Public Class CGuppyCBL
                             Exit For
                         End If
                     Next nBar
+                    If nBar < 0 Then Exit For
                 Next nDest
                 nNumCB = nNewNumCB
             End If
