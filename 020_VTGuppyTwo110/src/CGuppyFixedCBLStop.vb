@@ -48,6 +48,11 @@ Public Class CGuppyFixedCBLStop
             If bLong Then
                 ' CBL for longs
                 CGuppyCBL.CalculateCountback(lEntryRec, 1, afCloseLo, CInt(ParameterValue(0)), False, afCBL)
+                ' No countback level at the entry bar: the stop stays inactive.
+                If afCBL(lEntryRec) = 0 Then
+                    tExitInfo.bActive = False
+                    Exit Sub
+                End If
                 tExitInfo.fCurrentLossLevel = RoundLevel(afCBL(lEntryRec), oDP.TickSize)
                 ' Next level equals current level, so the stop does not trail.
                 tExitInfo.fNextLossLevel = tExitInfo.fCurrentLossLevel
@@ -66,6 +71,11 @@ Public Class CGuppyFixedCBLStop
             Else
                 ' CBL for shorts
                 CGuppyCBL.CalculateCountback(lEntryRec, 1, afCloseHi, CInt(ParameterValue(0)), True, afCBL)
+                ' No countback level at the entry bar: the stop stays inactive.
+                If afCBL(lEntryRec) = 0 Then
+                    tExitInfo.bActive = False
+                    Exit Sub
+                End If
                 tExitInfo.fCurrentLossLevel = RoundLevel(afCBL(lEntryRec), oDP.TickSize)
                 tExitInfo.fNextLossLevel = tExitInfo.fCurrentLossLevel
                 tExitInfo.bActive = True
