@@ -229,6 +229,7 @@ Public Class CGuppyTVLStop
 						If avUsedLow(lRec) <= vTradingLevel And bAlreadyExited Then
 							lExitRec = lRec
 							avTrailValues(lRec) = vTradingLevel
+							Exit For
 						End If
 						
 						If avFastValues(lRec) > avSlowValues(lRec) And avSlowValues(lRec) > vTradingLevel Then
@@ -258,6 +259,7 @@ Public Class CGuppyTVLStop
 						If avUsedHigh(lRec) >= vTradingLevel And bAlreadyExited Then
 							lExitRec = lRec
 							avTrailValues(lRec) = vTradingLevel
+							Exit For
 						End If
 						
 						If avFastValues(lRec) < avSlowValues(lRec) And avSlowValues(lRec) < vTradingLevel Then
