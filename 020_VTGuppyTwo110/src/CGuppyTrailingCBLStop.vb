@@ -63,7 +63,7 @@ Public Class CGuppyTrailingCBLStop
 			If bLong Then
 				' For a long trade, the countback runs over the lows with False. A short trade
 				' uses the highs with True.
-				CGuppyCBL.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec, avUsedLow, CInt(MyBase.ParameterValue(0)), False, afCBL)
+				CGuppyCBL.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec + 1, avUsedLow, CInt(MyBase.ParameterValue(0)), False, afCBL)
 				
 				' The stop starts at the countback value on the entry bar, not at the entry
 				' price.
@@ -100,7 +100,7 @@ Public Class CGuppyTrailingCBLStop
 				
 			Else
 				
-				CGuppyCBL.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec, avUsedHigh, CInt(MyBase.ParameterValue(0)), True, afCBL)
+				CGuppyCBL.CalculateCountback(lEntryRec, tExitInfo.nExitBar - lEntryRec + 1, avUsedHigh, CInt(MyBase.ParameterValue(0)), True, afCBL)
 				
 				fStopLevel = afCBL(lEntryRec)
 				fProtectiveLevel = afCBL(lEntryRec)
@@ -223,6 +223,7 @@ Public Class CGuppyTrailingCBLStop
 							avStopValues(lRec) = fStopLevel
 							' Closes the last flat piece at the exit bar.
 							oPlot.PlotPriceLine(lStepRec, avCBL(lStepRec), lRec, avCBL(lStepRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
+							Exit For
 						Else
 							' A trade still open at the last record gets its flat piece drawn
 							' to that record.
@@ -262,6 +263,7 @@ Public Class CGuppyTrailingCBLStop
 							lExitRec = lRec
 							avStopValues(lRec) = fStopLevel
 							oPlot.PlotPriceLine(lStepRec, avSlowCBL(lStepRec), lRec, avSlowCBL(lStepRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
+							Exit For
 						Else
 							If lRec = oDP.NumRec - 1 Then oPlot.PlotPriceLine(lStepRec, avSlowCBL(lStepRec), lRec, avSlowCBL(lStepRec), manLineColor(0), manLineStyle(0), manLineWidth(0))
 						End If

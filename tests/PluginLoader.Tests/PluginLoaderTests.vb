@@ -388,6 +388,27 @@ Public Class PluginLoaderTests
 
 #End Region
 
+#Region "Guppy"
+
+    ''' <summary>
+    ''' 020's trailing countback stop of 2 for a short from bar 2 to bar 5: the countback of the highs
+    ''' is 12 on bar 2, 11.5 on bar 3 and 11 on bar 4, each a new low, and 10.6 on bar 5, whose new
+    ''' low of 9 lowers the stop to 10.6, over that bar's high of 10.2: the stop is not hit.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTrailingCountbackStopOfAShortIsNotHitOnTheExitBarsNewLow()
+        Dim oStop As CStopBase = CVotingEngineLib.CreateStopObject(CStr(modSDK.gcolAllStops("Guppy Trailing CBL Stop")))
+        oStop.ParameterValue(0) = 2
+        Dim tExit As INSStops.TypeExitInfo
+        tExit.nExitBar = 5
+        oStop.CalculateExit(False, Series(Bar(10, 11, 9, 10), Bar(10, 12, 9.5, 11), Bar(11, 11.5, 10, 10.5), Bar(10.5, 11, 9.8, 10), Bar(10, 10.6, 9.6, 9.8), Bar(9.8, 10.2, 9, 9.2)),
+                            New VTIndi110.CIndicatorLib, 2, 10.5, False, Nothing, Nothing, tExit)
+        Assert.Equal(5, tExit.nExitBar)
+        Assert.False(tExit.bActive)
+    End Sub
+
+#End Region
+
     ''' <summary>Daily bars from 1 July 2024.</summary>
     Private Shared Function Series(ByVal ParamArray aafBars()() As Single) As CMadeSeries
         Return New CMadeSeries(#7/1/2024#, 1440, aafBars)
