@@ -172,10 +172,10 @@ Public Class CSystemCCIFP
         'Tack on ZoneLine values & labels
         '----------------------------------
         lStartIndex = modSystemSignals.GetStartIndex(afAvg)
-        ' The minimum skips the first lStartIndex records, while the maximum spans the whole
-        ' range.
+        ' The minimum skips the first lStartIndex records; the maximum spans the computed
+        ' averages, from lStartRec + 41 on.
         fPl = oIndicators.indMin(lStartRec + lStartIndex, lRecs - lStartIndex, afAvg)
-        fPh = oIndicators.indMax(lStartRec, lRecs, afAvg)
+        fPh = oIndicators.indMax(lStartRec + (lCCIPer3 * 2) - 1, lRecs - (lCCIPer3 * 2) + 1, afAvg)
 
         ' Slots 0-2 are labelled zone lines at the two levels and zero; slots 3-4 carry the range
         ' extremes with blank labels. Labels get the Singles by implicit conversion under Option
