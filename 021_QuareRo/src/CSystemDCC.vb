@@ -34,7 +34,7 @@ Public Class CSystemDCC
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
         Dim sNativeInfo As String = String.Empty
         Try
-            Return CType(mafParamValue(1), Integer)
+            Return CType(mafParamValue(0), Integer)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
