@@ -63,9 +63,9 @@ Public Class CSystemHeikenAshiReversal : Inherits CSystemBase
         Dim sNativeStack As String = String.Empty
 
         Try
-            ' Warmup is the maximum of parameter 0 alone. After a logged exception the function
+            ' Warmup is the larger of the maxima of parameters 0 and 2. After a logged exception the function
             ' returns 0.
-            Return CInt(afMaxParam(0))
+            Return CInt(System.Math.Max(afMaxParam(0), afMaxParam(2)))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
