@@ -201,8 +201,8 @@ Public Class CSystemRWI
 
         ' initial True Range MA; will contain TRMA[NP] at the end
         For iLB = lLBMax To 1 Step -1
-            ' Seeds each average with the iLB True Ranges ending at index lLBMax - 1.
-            For iTRMA = lLBMax - 1 To lLBMax - iLB Step -1
+            ' Seeds each average with the iLB True Ranges ending at index lStartRec + lLBMax - 1.
+            For iTRMA = lStartRec + lLBMax - 1 To lStartRec + lLBMax - iLB Step -1
                 afTRMA(iLB - 1) += afTR(iTRMA)
             Next iTRMA
             afTRMA(iLB - 1) /= iLB
@@ -216,8 +216,8 @@ Public Class CSystemRWI
             fRWILo = 0.0#
             iLB = lLBMax
             ' iLB counts down as iPrev moves forward, so iRec - iPrev always equals iLB. If lLBMin
-            ' + 2 exceeds lLBMax, this loop does not run and the record keeps 0.
-            For iPrev = iRec - lLBMax To iRec - (lLBMin + 1) - 1
+            ' exceeds lLBMax, this loop does not run and the record keeps 0.
+            For iPrev = iRec - lLBMax To iRec - lLBMin
                 ' calculate Average True Range
                 fATR = afTRMA(iLB - 1) * CSng(System.Math.Sqrt(System.Math.Abs(iLB)))
 
@@ -290,7 +290,7 @@ Public Class CSystemRWI
 
         ' Index 0 has no previous close, so its plain high-low range is used.
         afTR(0) = afArrHigh(0) - afArrLow(0)
-        For i = lStartRec + 1 To lEndRec
+        For i = System.Math.Max(lStartRec, 1) To lEndRec
             ' True Range is the true stock price movement for the day,
             ' true because gaps are considered as part of the price
             ' movement, if any.

@@ -124,4 +124,22 @@ Public Class SystemsTests
         Assert.Equal(New String() {"Short 20"}, RunSystem(CreateSystem("TLNBS"), New CMadeSeries(aafBars.ToArray()), Nothing))
     End Sub
 
+    ''' <summary>
+    ''' Bars rise by 1 with a range of 1 (low i, high i + 1, close i + 0.5), so each True Range after
+    ''' bar 0 is 1.5. With look-backs 2 to 3, bar 3's rise from bar 0's low, 4 over 1.33 * Sqrt(3),
+    ''' is 1.73 average ranges: the index of the highs passes 1 from bar 3 on, each bar a long.
+    ''' </summary>
+    <Fact>
+    Public Sub ARiseOfMoreThanTheAverageRangeOverTheLookBacksIsALongRandomWalkBreakout()
+        Dim aafBars As New List(Of Single())
+        For i As Integer = 0 To 7
+            aafBars.Add(Bar(i + 0.5F, i + 1, i, i + 0.5F))
+        Next
+        Dim oSystem As CSystemBase = CreateSystem("RWI")
+        oSystem.ParameterValue(0) = 2
+        oSystem.ParameterValue(1) = 3
+
+        Assert.Equal(New String() {"Long 3", "Long 4", "Long 5", "Long 6", "Long 7"}, RunSystem(oSystem, New CMadeSeries(aafBars.ToArray()), Nothing))
+    End Sub
+
 End Class
