@@ -224,7 +224,7 @@ Public Class CSystemVAPTB2
             ' Each test reads the previous record to detect a zero cross. A buy needs an upward
             ' cross while the lower band lies strictly inside the record's range. A sell is the
             ' mirror case on the upper band.
-            If afVAPDest(lCtr) > 0 AndAlso afVAPDest(lCtr - 1) <= 0 AndAlso _
+            If afVAPDest(lCtr) > 0 AndAlso afVAPDest(lCtr - 1) <= 0 AndAlso afVAPDest(lCtr - 1) <> Single.MinValue AndAlso _
                         afLow(lCtr) < afDest4(lCtr) AndAlso afHigh(lCtr) > afDest4(lCtr) Then
                 'Buy signal
                 oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lCtr, afVAPDest(lCtr), enuPCDChartZone.enuChartZoneSystemPlot)
