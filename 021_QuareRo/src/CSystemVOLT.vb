@@ -174,9 +174,9 @@ Public Class CSystemVOLT
                         lSignal = lSignal + 1
                         'ONCE CONSECUTIVE DAYS WITH INCREASING VOLUME
                         'EXCEED 'LCSB', GENERATE SELL SIGNAL
-                        If lSignal >= lTSB Then
-                            ' Sell fires on the lTSB-th qualifying day and disarms, so each peak
-                            ' gives at most one signal.
+                        If lSignal > lTSB Then
+                            ' Sell fires on the qualifying day after the lTSB-th and disarms, so
+                            ' each peak gives at most one signal.
                             oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, lLastSignal, _
                                                      afAverage(lLastSignal), enuPCDChartZone.enuChartZoneVolumePlot)
                             bUp = False
@@ -203,7 +203,7 @@ Public Class CSystemVOLT
                     If ((afVolume(lLastSignal) - afVolume(lLastSignal - 1)) / afAverage(lLastSignal)) > fTol Then
                         lSignal = lSignal + 1
                         ' Buy uses > rather than >=, so it needs lTSB + 1 qualifying days. With
-                        ' lTSB 2 a sell fires on the 2nd day and a buy on the 3rd.
+                        ' lTSB 2 a sell or a buy fires on the 3rd day.
                         If lSignal > lTSB Then
                             oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, lLastSignal, _
                                                      afAverage(lLastSignal), enuPCDChartZone.enuChartZoneVolumePlot)
