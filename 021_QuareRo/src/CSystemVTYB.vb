@@ -96,11 +96,10 @@ Public Class CSystemVTYB
 
         'PLOTS
         If bPlot Then
-            ' Trigger lines start one bar after the first bar that can signal. A signal on
-            ' lStartRec + lPeriods has no line drawn under it.
-            oPlot.PlotPriceIndicator(lStartRec + lPeriods + 1, lEndRec, afBuyTrigger, _
+            ' Trigger lines start on the first bar that can signal, lStartRec + lPeriods.
+            oPlot.PlotPriceIndicator(lStartRec + lPeriods, lEndRec, afBuyTrigger, _
                                      manLineColor(0), manLineStyle(0), manLineWidth(0))
-            oPlot.PlotPriceIndicator(lStartRec + lPeriods + 1, lEndRec, afSellTrigger, _
+            oPlot.PlotPriceIndicator(lStartRec + lPeriods, lEndRec, afSellTrigger, _
                                      manLineColor(1), manLineStyle(1), manLineWidth(1))
             oPlot.PlotVolumeSignals(oSignals)
         End If
