@@ -90,7 +90,7 @@ Dim lPeriod As Integer
 
     ' Create our signals and put them into the chartable, which is connected to
     ' the graphing component.
-    For lX = (lStartRec + lPeriod) To lEndRec
+    For lX = Math.Max(lStartRec + lPeriod, 2) To lEndRec
         '--- Bullish signals always come from the bottom up.
         If (afWR(lX - 1) < fMaxBear) AndAlso (afWR(lX) > afWR(lX - 1)) AndAlso (afWR(lX - 1) <= afWR(lX - 2)) Then
             ' Trough rule: the previous bar is below the lower level and no higher than the bar
