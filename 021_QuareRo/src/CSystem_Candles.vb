@@ -147,10 +147,9 @@ Public Class CSystemCHAP
         Dim fPrevInd As Single
 
         lPrevSignal = 0
-        ' Reading starts at lStartRec + 1, so the first pair compared is records lStartRec + 1 and
-        ' lStartRec + 2. Record lStartRec itself is never read, and a range of fewer than three
-        ' records gives no signals.
-        i = lStartRec + 1
+        ' Reading starts at lStartRec, so the first pair compared is records lStartRec and
+        ' lStartRec + 1. A range of fewer than two records gives no signals.
+        i = lStartRec
         If (i <= lEndRec) Then
             fPrevInd = afDest(i)
             i = i + 1
