@@ -99,7 +99,7 @@ Public Class COriginalTurtle
                                                 0, adwHighest, adwLowest) Then Exit Sub
 
         'Evaluate all bars in opt range for signals
-        For nLoop = nPlotDelay To nEndRec
+        For nLoop = nStartRec + nPlotDelay To nEndRec
 
             'Long Signal
             If (oDP.ArrClose(nLoop) > adwHighest(nLoop - 1)) And (oDP.ArrClose(nLoop - 1) <= adwHighest(nLoop - 2)) Then

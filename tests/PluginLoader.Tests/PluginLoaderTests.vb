@@ -388,6 +388,31 @@ Public Class PluginLoaderTests
 
 #End Region
 
+#Region "Turtle"
+
+    ''' <summary>
+    ''' 023's Turtle on a 3-bar channel, asked for bars 5 to 11, as the engine asks for a range
+    ''' after its warm-up: bars at 10 (9.5 to 10.5), a dip to 9.2 on bar 6, a close of 11 on bar 11.
+    ''' The channel of bars 5 to 11 is full from bar 7, so the first bar tested is 9 and the close
+    ''' over the 3-bar high of 10.5 on bar 11 is the only signal; bar 6's dip is no break.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTurtleTestsOnlyBarsWithAFullChannelOfItsRange()
+        Dim aafBars As New List(Of Single())
+        For i As Integer = 0 To 11
+            aafBars.Add(Bar(10, 10.5, 9.5, 10))
+        Next
+        aafBars(6) = Bar(10, 10, 9, 9.2)
+        aafBars(11) = Bar(10, 11, 10, 11)
+        Dim oSystem As CSystemBase = CVotingEngineLib.CreateSystemObject(CStr(modSDK.gcolAllSystems("Turtle")))
+        oSystem.ParameterValue(0) = 3
+        Dim oSignals As New CSignals
+        oSystem.CreateSignals(5, 11, Series(aafBars.ToArray()), oSignals, New VTIndi110.CIndicatorLib)
+        Assert.Equal({Tuple.Create(enuSignals.enuSignalsLong, 11)}, SignalsOf(oSignals))
+    End Sub
+
+#End Region
+
 #Region "Guppy"
 
     ''' <summary>
