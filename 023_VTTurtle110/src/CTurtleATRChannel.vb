@@ -58,9 +58,9 @@ Public Class CTurtleATRChannel
         Dim sNT As String = String.Empty
 
         Try
-            ' Only parameter 0 sets the reported warmup. If an accepted exception is caught, the
+            ' The longer of parameters 0 and 3 sets the reported warmup. If an accepted exception is caught, the
             ' function returns 0.
-            WarmupPeriod = CInt(afMaxParam(0))
+            WarmupPeriod = CInt(System.Math.Max(afMaxParam(0), afMaxParam(3)))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
