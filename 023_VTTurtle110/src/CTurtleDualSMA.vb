@@ -53,9 +53,9 @@ Public Class CTurtleDualSMA
         Dim sNT As String = String.Empty
 
         Try
-            ' Warmup is parameter 0, the first period. If an accepted exception is caught, the
-            ' function returns 0.
-            WarmupPeriod = CInt(afMaxParam(0))
+            ' Warmup is parameter 1, the second period, plus one bar. If an accepted exception is
+            ' caught, the function returns 0.
+            WarmupPeriod = CInt(afMaxParam(1)) + 1
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
@@ -89,7 +89,7 @@ Public Class CTurtleDualSMA
 
         If Not oIndicators.indSimpleMovAvg(nStartRec, iFirst, oDP.ArrClose, nSPeriods, afSMA2) Then Exit Sub
 
-        For nCount = nSPeriods + 1 To nEndRec
+        For nCount = nStartRec + nSPeriods + 1 To nEndRec
             ' Prior values 10.0 and 10.2 followed by 10.3 and 10.25 give a long. Equal averages on
             ' the current bar give no signal, while equality on the prior bar counts as the
             ' starting side.
