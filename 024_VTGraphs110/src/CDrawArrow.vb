@@ -486,9 +486,8 @@ Imports VelnoMex.modGraphUtils
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                ' The getter reads mnSelect, which MouseUp clears, while the setter stores
-                ' mbSelected, so the two can differ.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                ' The getter reads mbSelected, which the setter stores.
+                Selected = mbSelected
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -655,6 +654,7 @@ Imports VelnoMex.modGraphUtils
             oSet.ShowDialog()
 
             DoSettings = oSet.SettingsChanged
+            oSet.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
