@@ -111,7 +111,11 @@ Public Class CDrawCycleLines
 
             CalculateCycleLines()
 
-            If mfDistance = 0 Then Exit Sub
+            If mfDistance = 0 Then
+                moPCD.DrawScale = 0
+                moPCD.DrawMode = ePCDOrigDrawMode
+                Exit Sub
+            End If
 
             ' Each line runs from user y 0 to the user y of device row 10.
             fY = moPCD.YDevToUser(10, Me.mlScale)
@@ -514,9 +518,7 @@ Public Class CDrawCycleLines
             Dim sNativeStack As String = String.Empty
 
             Try
-                ' This reports whether a drag target is active, not mbSelected. It reads False
-                ' after MouseUp even while the boxes are still shown.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -663,6 +665,7 @@ Public Class CDrawCycleLines
             oSet.ShowDialog()
 
             DoSettings = oSet.SettingsChanged
+            oSet.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -787,7 +790,7 @@ Public Class CDrawCycleLines
             End If
         End If
 
-        fY1 = moPCD.YDevToUser(0, mlScale)
+        fY1 = moPCD.YUserToDev(0, mlScale)
 
         'find right vertical line that intersects
 
@@ -800,9 +803,9 @@ Public Class CDrawCycleLines
             'get dev coords
             fX1 = moPCD.XUserToDev(fX2, mlScale)
 
-            ' Lines are visited left to right, so once one lies right of the press, no later line
-            ' can match.
-            If x < fX1 Then Exit For
+            ' Lines are visited left to right, so once one lies right of the press beyond the
+            ' tolerance, no later line can match.
+            If x < fX1 - 4 Then Exit For
 
             If PointOnLine(x, y, fX1, 0, fX1, fY1, 4) = True Then
                 DoSelection = enuSelect.enuSelectAll
@@ -824,9 +827,9 @@ Public Class CDrawCycleLines
             'get dev coords
             fX1 = moPCD.XUserToDev(fX2, mlScale)
 
-            ' Lines are visited right to left, so once one lies left of the press, no later line
-            ' can match.
-            If x > fX1 Then Exit For
+            ' Lines are visited right to left, so once one lies left of the press beyond the
+            ' tolerance, no later line can match.
+            If x > fX1 + 4 Then Exit For
 
             If PointOnLine(x, y, fX1, 0, fX1, fY1, 4) = True Then
                 DoSelection = enuSelect.enuSelectAll
@@ -844,9 +847,8 @@ Public Class CDrawCycleLines
         If mfRec1 < 0 Then mfRec1 = 0
         If mfRec2 < 0 Then mfRec2 = 0
 
-        ' When both ends fall on the same record, mfDistance is not updated and keeps its previous
-        ' value.
-        If mfRec1 = mfRec2 Then Exit Sub
+        ' When both ends fall on the same record, there is no spacing and mfDistance is set to 0.
+        If mfRec1 = mfRec2 Then mfDistance = 0 : Exit Sub
 
         mfDistance = Math.Abs(mfRec1 - mfRec2)
 
