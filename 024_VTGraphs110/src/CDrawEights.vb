@@ -361,7 +361,7 @@ Public Class CDrawEights
         Get
             Dim sNativeExceptionInfo As String = String.Empty
             Try
-                Return (mnSelect <> enuSelect.enuSelectNone)
+                Return mbSelected
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
@@ -798,7 +798,9 @@ Public Class CDrawEights
             oSettingsForm.ShowDialog()
 
             ' Reports whether the dialog changed any settings.
-            Return (oSettingsForm.SettingsChanged)
+            Dim bChanged As Boolean = oSettingsForm.SettingsChanged
+            oSettingsForm.Dispose()
+            Return bChanged
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
