@@ -546,7 +546,7 @@ Public Class CDrawEllipse
 
             Try
 
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
 
             Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeCallstack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallstack, False)
@@ -706,6 +706,7 @@ Public Class CDrawEllipse
             frmTrendLineSetting.ShowDialog()
 
             DoSettings = frmTrendLineSetting.SettingsChanged
+            frmTrendLineSetting.Dispose()
 
         Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeCallstack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeCallstack, False)
