@@ -507,15 +507,14 @@ Imports VelnoMex.modGraphUtils
 	End Property
 
 	''' <summary>
-	''' The getter reports whether a drag target is active (mnSelect). The setter controls the
-	''' end-point handles (mbSelected). The two can differ.
+	''' The setter controls the end-point handles (mbSelected), which the getter reports.
 	''' </summary>
 	Public Overrides Property Selected() As Boolean
 		Get
 			Dim sNativeErr As String = String.Empty
 
 			Try
-				Return (mnSelect <> enuSelect.enuSelectNone)
+				Return mbSelected
 
 			Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErr, False)
@@ -647,14 +646,15 @@ Imports VelnoMex.modGraphUtils
 		Dim sNativeErr As String = String.Empty
 
 		Try
-			Dim frmSettings As frmTrendLineSet = New frmTrendLineSet
+			Using frmSettings As frmTrendLineSet = New frmTrendLineSet
 
-			frmSettings.Initialize(Me, moPCD)
-			frmSettings.Text = TL("Fibonacci Arc Study Settings")
-			frmSettings.ShowDialog()
-			' Returns whether the dialog changed anything. The dialog is the shared trend line
-			' settings form.
-			Return (frmSettings.SettingsChanged)
+				frmSettings.Initialize(Me, moPCD)
+				frmSettings.Text = TL("Fibonacci Arc Study Settings")
+				frmSettings.ShowDialog()
+				' Returns whether the dialog changed anything. The dialog is the shared trend line
+				' settings form.
+				Return (frmSettings.SettingsChanged)
+			End Using
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErr, False)
