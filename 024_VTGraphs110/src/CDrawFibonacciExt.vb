@@ -423,7 +423,7 @@ Imports VelnoMex
         Get
             Dim z As String = String.Empty
             Try
-                Selected = CBool(mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
             End Try
@@ -517,6 +517,7 @@ Imports VelnoMex
                         mfY1 = moSettings.fY1
                         mfY2 = moSettings.fY2
                         mfY3 = moSettings.fY3
+                        mbEditing = True
                     End If
                 End If
             End With 'Me
@@ -573,6 +574,7 @@ Imports VelnoMex
                 frmSettings.Text = TL("Fibonacci Extensions Study Settings")
                 frmSettings.ShowDialog()
                 DoSettings = frmSettings.SettingsChanged
+                frmSettings.Dispose()
             End With 'Me
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
