@@ -618,9 +618,9 @@ Option Explicit On
             Dim sStack As String = String.Empty
 
             Try
-                ' The getter reports the current drag target, not mbSelected. After MouseUp it
-                ' reads False even while the handles are shown.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                ' The getter reports mbSelected, so it reads True while the handles are shown,
+                ' also after MouseUp.
+                Selected = mbSelected
 
             Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
                 ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
@@ -780,6 +780,7 @@ Option Explicit On
             oFrm.Text = ZenveLor.modLocalize.TL("Gann Fan Study Settings")
             oFrm.ShowDialog()
             DoSettings = oFrm.SettingsChanged
+            oFrm.Dispose()
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
