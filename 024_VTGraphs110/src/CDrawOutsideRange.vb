@@ -46,8 +46,8 @@ Public Class CDrawOutsideRange
   Private mfHeight As Single
   Private mfMinHeight As Single
   ''' <summary>
-  ''' Set on the first mouse release or when a band is assigned through SetProperties. After that
-  ''' the bands keep their own values.
+  ''' Set on the first mouse release, when a band is assigned through SetProperties, or when a
+  ''' placed tool is restored. After that the bands keep their own values.
   ''' </summary>
   Private mbInit As Boolean
 
@@ -308,6 +308,7 @@ Public Class CDrawOutsideRange
           mfY2 = moSettings.fY2
           mfYR1 = moSettings.fYR1
           mfYR2 = moSettings.fYR2
+          mbInit = True
         Else
           mbRealLine = False
         End If
@@ -532,15 +533,14 @@ Public Class CDrawOutsideRange
   End Property
 
   ''' <summary>
-  ''' The getter reports whether a part is grabbed for dragging. The setter writes mbSelected, which
-  ''' only controls handle drawing.
+  ''' The setter writes mbSelected, which controls handle drawing and which the getter reports.
   ''' </summary>
   Public Overrides Property Selected() As Boolean
     Get
       Dim sNativeTrace As String = String.Empty
 
       Try
-        Return mnSelect <> enuSelect.enuSelectNone
+        Return mbSelected
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeTrace)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeTrace)
       End Try
@@ -652,6 +652,7 @@ Public Class CDrawOutsideRange
         mfY2 = moSettings.fY2
         mfYR1 = moSettings.fYR1
         mfYR2 = moSettings.fYR2
+        mbInit = True
       End If
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeTrace)
@@ -746,7 +747,7 @@ Public Class CDrawOutsideRange
 
       End With
 
-      If Not IntersectLineRect(tP2, tPoint, tRect, tRect2, tIntersect1, tIntersect2) Then
+      If Not IntersectLineRect(tP1, tP2, tRect, tRect2, tIntersect1, tIntersect2) Then
         ' In a timeframe other than the one the tool was placed in, a miss is not treated as
         ' outdated.
         If moSettings.nPeriod <> oDP.Periodicity OrElse moSettings.nCompression <> oDP.Compression Then Return False
@@ -804,6 +805,7 @@ Public Class CDrawOutsideRange
       frmSettings.Text = TL("Outside Range Settings")
       frmSettings.ShowDialog()
       bChanged = frmSettings.SettingsChanged
+      frmSettings.Dispose()
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeTrace)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeTrace)
     End Try
