@@ -39,6 +39,7 @@ Imports VelnoMex.modGraphUtils
     Private mfX2Orig As Single
     Private mfY1Orig As Single
     Private mfY2Orig As Single
+    Private mfDistanceOrig As Single
 
     ''' <summary>
     ''' This is the last pointer position in user units, used for incremental moves.
@@ -193,6 +194,7 @@ Imports VelnoMex.modGraphUtils
                 End If
                 moSettings.fY1 = mfY1
                 moSettings.fY2 = mfY2
+                moSettings.fDistance = mfDistance
             End If
             moSettings.nRealLine = mbRealLine
             GetSettings = moSettings.WriteToBinary
@@ -324,6 +326,7 @@ Imports VelnoMex.modGraphUtils
                 mfX2Orig = mfX2
                 mfY1Orig = mfY1
                 mfY2Orig = mfY2
+                mfDistanceOrig = mfDistance
                 mnSelect = nSelect
                 mbMouseIn = (mnSelect <> enuSelect.enuSelectNone)
 
@@ -444,6 +447,7 @@ Imports VelnoMex.modGraphUtils
                         Or Not mfX2Orig = mfX2 _
                         Or Not mfY1Orig = mfY1 _
                         Or Not mfY2Orig = mfY2 _
+                        Or Not mfDistanceOrig = mfDistance _
                         Then
                 moPCD.GraphChange(Me)
             End If
@@ -477,9 +481,7 @@ Imports VelnoMex.modGraphUtils
         Get
             Dim sSource As String = String.Empty
             Try
-                ' This reflects the part being dragged, which MouseUp resets to none. It does not
-                ' reflect mbSelected.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -565,6 +567,7 @@ Imports VelnoMex.modGraphUtils
                     mfX2 = ConvertDateToTBO(moSettings.dX2, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                     mfY1 = moSettings.fY1
                     mfY2 = moSettings.fY2
+                    mfDistance = moSettings.fDistance
                 End If
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
@@ -622,6 +625,7 @@ Imports VelnoMex.modGraphUtils
             oSet.ShowDialog()
             ' This is True only when the modal dialog reports a change.
             DoSettings = oSet.SettingsChanged
+            oSet.Dispose()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

@@ -220,6 +220,39 @@ Public Class DrawingTests
         Assert.True(oChart.Changes > nChanges, "the chart was not told of the change")
     End Sub
 
+    ''' <summary>
+    ''' A part the user dragged after placing, the parallel line's gap or the outside range's upper
+    ''' band, is where it was put when the chart rebuilds the drawing from its saved settings.
+    ''' </summary>
+    <Theory>
+    <InlineData(GetType(CDrawParallelLines), 2, 10, 6, 14, 4, 5.33!, 8.33!)>
+    <InlineData(GetType(CDrawOutsideRange), 2, 30, 10, 10, 10, 21, 25)>
+    Public Sub ADraggedPartIsKeptWhenTheDrawingIsSavedAndRebuilt(ByVal oType As Type, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal fGrabX As Single, ByVal fGrabY As Single, ByVal fDropY As Single)
+        Dim oDP As CMadeData = RisingBars()
+        Dim oGraph As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        Dim oChart As CMadeChart = NewChart(oDP, oGraph)
+        oChart.Place(oGraph, fX1, fY1, fX2, fY2)
+        Dim aafPlaced()() As Single = Drawn(oChart)
+        oChart.Place(oGraph, fGrabX, fGrabY, fGrabX, fDropY)
+        Dim aafDragged()() As Single = Drawn(oChart)
+
+        Dim oCopy As CGraphBase = CType(Activator.CreateInstance(oType), CGraphBase)
+        oCopy.SetSettings(oGraph.GetSettings())
+
+        Assert.NotEqual(aafPlaced, aafDragged)
+        Assert.Equal(aafDragged, Drawn(NewChart(oDP, oCopy)))
+    End Sub
+
+    <Fact>
+    Public Sub SineWaveIsDeletedByAPressOnIt()
+        Dim oWave As New CDrawSineWave
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oWave)
+        oChart.Place(oWave, 2, 10, 10, 20)
+
+        Assert.False(oWave.Delete(oChart.XUserToDev(16, 1), oChart.YUserToDev(15, 1), 0, 0, oChart.Width, oChart.Height))
+        Assert.True(oWave.Delete(oChart.XUserToDev(6, 1), oChart.YUserToDev(15, 1), 0, 0, oChart.Width, oChart.Height))
+    End Sub
+
     <Fact>
     Public Sub SystemPlotPutsAPluginsLineOnTheChart()
         Dim oDP As CMadeData = RisingBars()
