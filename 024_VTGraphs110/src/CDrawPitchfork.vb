@@ -672,7 +672,7 @@ Public Class CDrawPitchfork
 		Get
 			Dim a_szMessage As String = String.Empty
 			Try
-				Name = "CDrawPitchfork: " & CStr(IIf(moDP Is Nothing, "", moDP.Symbol))
+				Name = "CDrawPitchfork: " & CStr(If(moDP Is Nothing, "", moDP.Symbol))
 			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
 				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
 			End Try
@@ -683,9 +683,8 @@ Public Class CDrawPitchfork
 		Get
 			Dim a_szMessage As String = String.Empty
 			Try
-				' The getter reports the current press hit (mnSelect), not the value last set.
 				' mbSelected drives handle drawing and IsEmpty.
-				Selected = Not (mnSelect = enuSelect.enuSelectNone)
+				Selected = mbSelected
 			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
 				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
 			End Try
@@ -846,6 +845,7 @@ Public Class CDrawPitchfork
 			oForm.Text = ZenveLor.modLocalize.TL("Andrew's Pitchfork Study Settings")
 			oForm.ShowDialog()
 			DoSettings = oForm.SettingsChanged
+			oForm.Dispose()
 		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
 		End Try
