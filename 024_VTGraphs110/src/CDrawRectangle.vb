@@ -484,9 +484,7 @@ Imports VelnoMex.modGraphUtils
             Dim zsNativeStack As String = String.Empty
 
             Try
-                ' Reports whether a drag is active (mnSelect), not the handle flag that the setter
-                ' writes.
-                Selected = mnSelect <> enuSelect.enuSelectNone
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, zsNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & zsNativeStack, False)
             End Try
@@ -531,8 +529,8 @@ Imports VelnoMex.modGraphUtils
                 Case 107
                     moSettings.lTag = CInt(Value)
                 Case 111
-                    mbInRange = True
-                    moSettings.InRange = True
+                    mbInRange = CBool(Value)
+                    moSettings.InRange = mbInRange
                 Case -9996
                     moSettings.GraphType = CType(Value, enuGraphType)
                 Case -9999
@@ -626,17 +624,19 @@ Imports VelnoMex.modGraphUtils
         Dim zsNativeStack As String = String.Empty
 
         Try
-            With New frmTrendLineSet
-                Call .Initialize(Me, moPCD)
-                If mbInRange Then
-                    .Text = TL("Inside Range Settings")
-                Else
-                    .Text = TL("Rectangle Line Settings")
-                End If
-                Call .ShowDialog()
-                ' Returns whether the dialog changed the settings.
-                DoSettings = .SettingsChanged
-            End With
+            Using oFrm As New frmTrendLineSet
+                With oFrm
+                    Call .Initialize(Me, moPCD)
+                    If mbInRange Then
+                        .Text = TL("Inside Range Settings")
+                    Else
+                        .Text = TL("Rectangle Line Settings")
+                    End If
+                    Call .ShowDialog()
+                    ' Returns whether the dialog changed the settings.
+                    DoSettings = .SettingsChanged
+                End With
+            End Using
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, zsNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & zsNativeStack, False)
         End Try
