@@ -41,6 +41,7 @@ Imports VelnoMex
     Private mfY1Orig As Single
     Private mfY2Orig As Single
     Private mfWidthOrig As Single
+    Private mfRatioOrig As Single
     ''' <summary>
     ''' Last mouse position in user units, used for whole-tool drag deltas.
     ''' </summary>
@@ -187,9 +188,8 @@ Imports VelnoMex
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                ' Reports whether a handle or the whole tool is held; MouseUp returns mnSelect to
-                ' None.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                ' Reports the selection state last set through the setter.
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -438,6 +438,7 @@ Imports VelnoMex
                 mfY1Orig = mfY1
                 mfY2Orig = mfY2
                 mfWidthOrig = moSettings.fWidth
+                mfRatioOrig = moSettings.fRatio
                 ' Remember selected point
                 mnSelect = nSelect
                 mbMouseIn = (mnSelect <> enuSelect.enuSelectNone)
@@ -586,9 +587,9 @@ Imports VelnoMex
 
             ' Changed the size
             mnSelect = enuSelect.enuSelectNone
-            ' Only the positions and width are compared with the MouseDown snapshot, and
+            ' Only the positions, width and ratio are compared with the MouseDown snapshot, and
             ' GraphChange is raised only if one of them differs.
-            If mfX1Orig <> mfX1 Or mfX2Orig <> mfX2 Or mfY1Orig <> mfY1 Or mfY2Orig <> mfY2 Or mfWidthOrig <> moSettings.fWidth Then moPCD.GraphChange(Me)
+            If mfX1Orig <> mfX1 Or mfX2Orig <> mfX2 Or mfY1Orig <> mfY1 Or mfY2Orig <> mfY2 Or mfWidthOrig <> moSettings.fWidth Or mfRatioOrig <> moSettings.fRatio Then moPCD.GraphChange(Me)
             MouseUp = True
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -605,6 +606,7 @@ Imports VelnoMex
             ' The dialog is modal; the result is its SettingsChanged flag.
             oSettings.ShowDialog()
             DoSettings = oSettings.SettingsChanged
+            oSettings.Dispose()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
