@@ -215,9 +215,8 @@ Public Class CDrawSignal
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                ' Reflects mnSelect, which MouseUp resets to none. The setter writes mbSelected,
-                ' which drives DrawSelection and IsEmpty.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                ' The setter writes mbSelected, which drives DrawSelection and IsEmpty.
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -263,9 +262,9 @@ Public Class CDrawSignal
         Dim sNativeInfo As String = String.Empty
         Try
             moSettings.LoadFromBinary(Value)
-            ' The ordinal is recomputed only for a signal that was already placed. Any load then
-            ' marks the signal as placed. Both operands of And are evaluated.
-            If Not moDP Is Nothing And mbRealSignal Then
+            ' The ordinal is recomputed whenever a data provider is set. Any load then
+            ' marks the signal as placed.
+            If Not moDP Is Nothing Then
                 mfX1 = ConvertDateToTBO(moSettings.dX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                 mfY1 = moSettings.fY1
                 Call CalcDeviceCoords()
