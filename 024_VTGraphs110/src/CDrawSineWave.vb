@@ -456,9 +456,8 @@ Public Class CDrawSineWave
             Dim sStack As String = String.Empty
             
             Try
-                ' Get reports whether a part is being dragged (mnSelect). Set changes mbSelected,
-                ' which controls drawing of the handles.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                ' Set changes mbSelected, which controls drawing of the handles.
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
             End Try
@@ -580,6 +579,7 @@ Public Class CDrawSineWave
             frmD.ShowDialog()
             'Return done
             DoSettings = frmD.SettingsChanged
+            frmD.Dispose()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
@@ -668,7 +668,7 @@ Public Class CDrawSineWave
                 Return enuSelect.enuSelectPoint1
             ElseIf bBoxes AndAlso Abs(x - fX2) <= 3 And Abs(y - fY2) <= 3 Then
                 Return enuSelect.enuSelectPoint2
-            ElseIf bBoxes AndAlso x >= fX1 AndAlso x <= fX2 Then
+            ElseIf x >= Min(fX1, fX2) AndAlso x <= Max(fX1, fX2) Then
                 If Abs(y - (fY + (moSettings.fAmplitude * (fY2 - fY1) / 2!))) <= 3 OrElse _
                    Abs(y - (fY - (moSettings.fAmplitude * (fY2 - fY1) / 2!))) <= 3 Then
                     Return enuSelect.enuSelectAmplitude
