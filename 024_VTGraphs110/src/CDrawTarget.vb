@@ -399,7 +399,7 @@ Imports ZenveLor.enuGraphType
         Get
             Dim cSource As String = String.Empty
             Try
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
             End Try
@@ -519,6 +519,7 @@ Imports ZenveLor.enuGraphType
             oDlg.Text = TL("Target Line Settings")
             oDlg.ShowDialog()
             DoSettings = oDlg.SettingsChanged
+            oDlg.Dispose()
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
         End Try
