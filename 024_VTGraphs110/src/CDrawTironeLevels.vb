@@ -480,7 +480,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 
 			Try
 
-				Return mnSelect <> enuSelect.enuSelectNone
+				Return mbSelected
 
 			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sHandlerStack)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHandlerStack, False)
@@ -610,11 +610,12 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 
 		Try
 
-			Dim frmG As New frmTrendLineSet
-			frmG.Initialize(Me, moPCD)
-			frmG.Text = TL("Tirone Levels Study Settings")
-			frmG.ShowDialog()
-			Return frmG.SettingsChanged
+			Using frmG As New frmTrendLineSet
+				frmG.Initialize(Me, moPCD)
+				frmG.Text = TL("Tirone Levels Study Settings")
+				frmG.ShowDialog()
+				Return frmG.SettingsChanged
+			End Using
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sHandlerStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sHandlerStack, False)
@@ -727,9 +728,7 @@ Public Class CDrawTironeLevels : Inherits CGraphBase
 		If nRec2 < 0 Then nRec2 = 0
 		If nRec1 >= moDP.NumRec Then nRec1 = moDP.NumRec - 1
 		If nRec2 >= moDP.NumRec Then nRec2 = moDP.NumRec - 1
-		' When both ends map to the same record the outputs keep the values the caller passed in,
-		' which in Draw are zero.
-		If nRec1 = nRec2 Then Exit Sub
+		' When both ends map to the same record the levels come from that single bar.
 
 		fHigh = moDP.High(nRec1)
 		fLow = moDP.Low(nRec1)
