@@ -260,8 +260,7 @@ Public Class CDrawTrendline
     End Property
 
     ''' <summary>
-    ''' The getter reports drag state (mnSelect), while the setter stores mbSelected, so a read does
-    ''' not always return the last value written.
+    ''' The getter returns mbSelected, the value the setter stores.
     ''' </summary>
     Public Overrides Property Selected() As Boolean
         Get
@@ -269,7 +268,7 @@ Public Class CDrawTrendline
 
             Try
                 'Note: Get the selection state of the graph
-                Selected = (Not mnSelect = enuSelect.enuSelectNone)
+                Selected = mbSelected
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
                 LogError(ex, Err.Number, Err.Description,
@@ -368,7 +367,7 @@ Public Class CDrawTrendline
 
                 If Not moDP Is Nothing AndAlso Not moSettings Is Nothing Then
                     If Not moDP.Period.TimeBased Then
-                        bSameTimeframe = Not (moDP.Periodicity = moSettings.nPeriod OrElse moDP.Compression <> moSettings.nCompression)
+                        bSameTimeframe = Not (moDP.Periodicity <> moSettings.nPeriod OrElse moDP.Compression <> moSettings.nCompression)
                     Else
                         ' For time-based periods the timeframe counts as the same when the chart's
                         ' periodicity is not above the line's and, at equal periodicity, its
@@ -704,6 +703,7 @@ Public Class CDrawTrendline
             frmTemp.ShowDialog()
 
             DoSettings = frmTemp.SettingsChanged
+            frmTemp.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
             LogError(ex, Err.Number, Err.Description,
