@@ -422,9 +422,7 @@ Imports VelnoMex
             Dim sCallStack As String = String.Empty
 
             Try
-                ' This reports the drag state, not mbSelected. After MouseUp clears mnSelect it
-                ' returns False even while mbSelected is True.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
@@ -572,11 +570,15 @@ Imports VelnoMex
             Dim oFrm As frmTrendLineSet
 
             oFrm = New frmTrendLineSet()
-            oFrm.Initialize(Me, moPCD)
-            oFrm.Text = TL("Vertical Line Settings")
-            oFrm.ShowDialog()
-            ' ShowDialog is modal, so this reads the result after the dialog closes.
-            DoSettings = oFrm.SettingsChanged
+            Try
+                oFrm.Initialize(Me, moPCD)
+                oFrm.Text = TL("Vertical Line Settings")
+                oFrm.ShowDialog()
+                ' ShowDialog is modal, so this reads the result after the dialog closes.
+                DoSettings = oFrm.SettingsChanged
+            Finally
+                oFrm.Dispose()
+            End Try
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
