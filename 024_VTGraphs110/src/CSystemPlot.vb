@@ -2141,7 +2141,7 @@ Imports ZenveLor
                         ' compression, not moDP's.
                         oDP = oDP.GetDPEx(oChild.Symbol, oChild.Country, oChild.Exchange, oChild.SymbolType, mnPeriodicity, mnCompression)
                         bAdjusted = True
-                        msCaption = msCaption & " [" & oChild.Symbol & "]"
+                        If Not msCaption.EndsWith(" [" & oChild.Symbol & "]") Then msCaption = msCaption & " [" & oChild.Symbol & "]"
                     End If
                 End If
             End If
