@@ -1864,8 +1864,8 @@ Public Class CSystemPlotObj
 
 
         If Not (mafValue Is Nothing) Then
+            nRec = nRec - mnStartRec
             If nRec <= mafValue.Length - 1 Then
-                nRec = nRec - mnStartRec
                 'Make sure price is within bounds of visible price data
                 If nRec >= 0 Then
                     If mafValue(nRec) < -1.0E+20 Or mafValue(nRec) > 1.0E+20 Then
@@ -2427,6 +2427,7 @@ Public Class CSystemPlotObj
                     mlCurrentScale = mlDrawScale
                     moPicture.SetChartAreaUserScaleFrom(mnGraphZone, mlCurrentScale)
                 Else
+                    mlCurrentScale = 0
                     Return False
                 End If
         End Select
