@@ -280,6 +280,7 @@ Friend Class frmTrendLineSet
         Dim sMsg As String = ""
 
         Try
+            If Not CheckInput() Then Exit Sub
             WriteSettings()
             Me.Close()
             If mbSettingsChanged Then
@@ -450,10 +451,14 @@ Friend Class frmTrendLineSet
             If Not (CheckInteger(txtNumExtendBars, 1, 32000)) Then
                 GoTo CheckInputExit
             End If
-            ' Only EightsTool checks the divide-by field. For other types that field is hidden or
-            ' disabled.
+            ' EightsTool checks the divide-by field as a whole number, RewardRiskTool as its ratio.
+            ' For other types that field is hidden or disabled.
             If moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeEights Then
                 If Not (CheckInteger(txtDivideBy, 1, 16)) Then
+                    GoTo CheckInputExit
+                End If
+            ElseIf moGraph.Type = ZenveLor.enuGraphType.enuGraphTypeRewardRisk Then
+                If Not (CheckSingle(txtDivideBy, Single.MinValue, Single.MaxValue)) Then
                     GoTo CheckInputExit
                 End If
             End If
