@@ -285,9 +285,9 @@ Public Class CPatternCandleBH
                 ' The rectangle's vertical extent is whatever nLow and nHigh GetExtremes leaves
                 ' for the pattern's bars.
                 GetExtremes(oDP, aPatternData(i).nStartRec, aPatternData(i).nEndRec, nLow, nHigh, nLowLine, nHighLine)
-                ' Style and width always come from slot 0 here, whereas PlotSpecificPattern
-                ' indexes all three by direction.
-                oPlot.PlotPriceEngulfRect(aPatternData(i).nStartRec, aPatternData(i).nEndRec, nHigh, nLow, manLineColor(nLineColor), manLineStyle(0), manLineWidth(0))
+                ' Colour, style and width are all indexed by direction, as in
+                ' PlotSpecificPattern.
+                oPlot.PlotPriceEngulfRect(aPatternData(i).nStartRec, aPatternData(i).nEndRec, nHigh, nLow, manLineColor(nLineColor), manLineStyle(nLineColor), manLineWidth(nLineColor))
             Next i
 
         Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg) = True
