@@ -409,8 +409,8 @@ Public Class CPatternCandleKCK
                     ' Positive, including neutral, maps to 0.
                     nDirection = IIf(.nDirection = enuSignalSign.enuLong, 1, 0)
                     Call GetExtremes(oDP, .nStartRec, .nEndRec, fTopPrice, fBottomPrice, nBottomBar, nTopBar)
-                    ' Only the colour follows direction. Line style and width always use entry 0.
-                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fBottomPrice, fTopPrice, manLineColor(nDirection), manLineStyle(0), manLineWidth(0))
+                    ' Colour, line style and line width all follow direction.
+                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fBottomPrice, fTopPrice, manLineColor(nDirection), manLineStyle(nDirection), manLineWidth(nDirection))
                 End With
             Next nx
 
