@@ -365,11 +365,10 @@ Public Class CPatternCandleMES
                 GetExtremes(oDP, atData(nInst).nStartRec, atData(nInst).nEndRec, _
                     fExtremeLow, fExtremeHigh, nExLowBar, nExHighBar)
 
-                ' Colour depends on direction, but line style and width always come from index 0
-                ' here.
+                ' Colour, line style and width all depend on direction.
                 oPlot.PlotPriceEngulfRect( _
                     atData(nInst).nStartRec, atData(nInst).nEndRec, fExtremeHigh, fExtremeLow, _
-                            manLineColor(i), manLineStyle(0), manLineWidth(0))
+                            manLineColor(i), manLineStyle(i), manLineWidth(i))
             Next
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
