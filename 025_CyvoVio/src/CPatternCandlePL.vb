@@ -466,9 +466,8 @@ Public Class CPatternCandlePL
                 ' GetExtremes returns lower then upper, while PlotPriceEngulfRect takes upper then
                 ' lower. Keep the argument order straight when editing either call.
                 GetExtremes(oDP, atAllPatternResults(nPatternResult).nStartRec, atAllPatternResults(nPatternResult).nEndRec, dLower, dUpper, nLowerBar, nUpperBar)
-                ' Only the colour follows direction here; style and width always use entry 0.
-                ' PlotSpecificPattern indexes all three by direction.
-                oPlot.PlotPriceEngulfRect(atAllPatternResults(nPatternResult).nStartRec, atAllPatternResults(nPatternResult).nEndRec, dUpper, dLower, manLineColor(nLineStyleDirection), manLineStyle(0), manLineWidth(0))
+                ' Colour, style and width all follow direction here, as in PlotSpecificPattern.
+                oPlot.PlotPriceEngulfRect(atAllPatternResults(nPatternResult).nStartRec, atAllPatternResults(nPatternResult).nEndRec, dUpper, dLower, manLineColor(nLineStyleDirection), manLineStyle(nLineStyleDirection), manLineWidth(nLineStyleDirection))
 
             Next nPatternResult
 
