@@ -344,9 +344,8 @@ Public Class CPatternCandleTI
           ' The rectangle's top and bottom are the prices GetExtremes returns for the pattern's
           ' start through end records. The low and high record numbers are not used.
           GetExtremes(oDP, .nStartRec, .nEndRec, nLowPrice, nHighPrice, nLowRecord, nHighRecord)
-          ' Only the colour depends on the direction. Line style and width always come from index
-          ' 0.
-          oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, nHighPrice, nLowPrice, manLineColor(nTrend), manLineStyle(0), manLineWidth(0))
+          ' Colour, line style and width are all picked by the direction.
+          oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, nHighPrice, nLowPrice, manLineColor(nTrend), manLineStyle(nTrend), manLineWidth(nTrend))
         End With
       Next
 
