@@ -308,10 +308,9 @@ Public Class CPatternCandleTM
 				' first and last record.
 				GetExtremes(oDP, tPattern.nStartRec, tPattern.nEndRec, nHigh, nLow, nLowestRec, nHighestRec)
 
-				' Colour follows direction, but style and width always use entry 0 here, whereas
-				' PlotSpecificPattern picks all three by direction.
+				' Colour, style and width all follow direction, as in PlotSpecificPattern.
 				oPlot.PlotPriceEngulfRect(tPattern.nStartRec, tPattern.nEndRec, nLow, nHigh, _
-				manLineColor(nDirectionIndex), manLineStyle(0), manLineWidth(0))
+				manLineColor(nDirectionIndex), manLineStyle(nDirectionIndex), manLineWidth(nDirectionIndex))
 
 			Next nPatternIndex
 
