@@ -305,15 +305,15 @@ Public Class CPatternCandleTO
             'Loop around all patterns
             For i = 0 To atAllPatterns.Length - 1
 
-                ' Index 1 is used for bullish and 0 for everything else. Here only the colour
-                ' follows the direction, and style and width always use entry 0.
+                ' Index 1 is used for bullish and 0 for everything else. Colour, style and width
+                ' all follow the direction, as in the single-pattern plot.
                 nSignal = IIf(atAllPatterns(i).nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
 
                 'get the extremes
                 GetExtremes(oDP, atAllPatterns(i).nStartRec, atAllPatterns(i).nEndRec, sngMax, sngMin, nMaxPos, nMinPos)
 
                 'plot the pattern
-                oPlot.PlotPriceEngulfRect(atAllPatterns(i).nStartRec, atAllPatterns(i).nEndRec, sngMin, sngMax, manLineColor(nSignal), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(atAllPatterns(i).nStartRec, atAllPatterns(i).nEndRec, sngMin, sngMax, manLineColor(nSignal), manLineStyle(nSignal), manLineWidth(nSignal))
 
             Next
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
