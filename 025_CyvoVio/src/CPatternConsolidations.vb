@@ -624,6 +624,7 @@ Public Class CPatternConsolidations
         mfMaxLeadinRetracement = mafParamValue(enuPARMS.enuParmMaxLeadInRetracement)
         mfMaxPatternRetraceFactor = mafParamValue(enuPARMS.enuParmMaxPatternRetraceFactor)
         mfMaxOppositeExtension = mafParamValue(enuPARMS.enuParmMaxOppositeExtension)
+        mnMinPatternLength = mafParamValue(enuPARMS.enuParmMinPatternLength)
         mnMaxPatternLength = mafParamValue(enuPARMS.enuParmMaxPatternLength)
         mfCenterlineAllowance = mafParamValue(enuPARMS.enuParmCenterlineAllowance)
         mfAnchorToEBFactor = mafParamValue(enuPARMS.enuParmAnchorToEBFactor)
@@ -1383,6 +1384,8 @@ Public Class CPatternConsolidations
                     End If
                 End If
 
+            Else
+                RebuildPatterns = True
             End If
         Next i
     End Function
