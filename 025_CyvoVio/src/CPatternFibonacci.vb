@@ -138,12 +138,12 @@ Public Class CPatternFibonacci
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sStackTrace As String = String.Empty        ' Holds the function's name for error handling.
         Try
-            ' All ten parameters must be positive. From their use here: 0 to 2 are the minimum
+            ' All parameters but 7 must be positive; 7 may also be 0. From their use here: 0 to 2 are the minimum
             ' box counts for 38, 50 and 62 percent; 3 is the confirmation window in bars; 4 is
             ' the minimum bar span; 5 is the box size; 6 is the reversal; 7 is the ratio
             ' filter; 8 and 9 are the minimum and maximum pattern span in bars.
             If mafParamValue(0) > 0 And mafParamValue(1) > 0 And mafParamValue(2) > 0 And mafParamValue(3) > 0 And mafParamValue(4) > 0 _
-           And mafParamValue(5) > 0 And mafParamValue(6) > 0 And mafParamValue(7) > 0 And mafParamValue(8) > 0 And mafParamValue(9) > 0 Then
+           And mafParamValue(5) > 0 And mafParamValue(6) > 0 And mafParamValue(7) >= 0 And mafParamValue(8) > 0 And mafParamValue(9) > 0 Then
                 Return True
             Else
                 sErrorDescription = "Not all parameters are set!"
@@ -216,10 +216,10 @@ Public Class CPatternFibonacci
                 ' below.
                 oCalc.PointAndFigureData(atPNFColumns, CR, atPNFBoxes, CY, adPNF)
 
-                ' Returning here ends the whole scan, so patterns already found at smaller box
-                ' sizes are not returned.
+                ' A box size with no columns or boxes is skipped, and the scan goes on with
+                ' the next size.
                 If CR = 0 And CY = 0 Then
-                    Return Nothing
+                    Continue For
                 End If
 
                 If oDP Is Nothing OrElse oDP.NumRec = 0 Then
@@ -367,10 +367,10 @@ Public Class CPatternFibonacci
 
                 oCalc.PointAndFigureData(atPNFColumns, CR, atPNFBoxes, CY, adPNF)
 
-                ' Returning here ends the scan over all box sizes, including those already
-                ' processed.
+                ' A box size with no columns or boxes is skipped, and the scan goes on with
+                ' the next size.
                 If CR = 0 And CY = 0 Then
-                    Return Nothing
+                    Continue For
                 End If
 
                 If oDP Is Nothing OrElse oDP.NumRec = 0 Then
@@ -893,6 +893,7 @@ Public Class CPatternFibonacci
                         nStartRec = oDP.FindRecordByDate(atResults(n).dStartDate)
                         afValue(nResultCount) = nEndRec - nStartRec
                 End Select
+                nResultCount += 1
             Next
 
             Return afValue
