@@ -217,7 +217,7 @@ Public Class CPatternGap
             afHigh = oDP.ArrHigh
             afLow = oDP.ArrLow
             'If the gap percent is greater than GapPercentFilter then filter out the day
-            Call MovingAverageGap(nStartRec, nEndRec, afHigh, afLow, afAvgGapUp, afAvgGapDown)
+            Call MovingAverageGap(Math.Max(0, nStartRec - CInt(mafParamValue(3)) - 1), nEndRec, afHigh, afLow, afAvgGapUp, afAvgGapDown)
 
             ' The lower bound keeps nRec - mafParamValue(3) - 1 at or above mafParamValue(5) - 1,
             ' so price and average indexes stay non-negative when mafParamValue(5) is at least 1.

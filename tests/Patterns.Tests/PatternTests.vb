@@ -76,6 +76,34 @@ Public Class PatternTests
     End Sub
 
     ''' <summary>
+    ''' Sixteen rising bars in one rising column, each opening 1% above the bar before, but bar 14 3%
+    ''' above bar 13. Against an average gap of 1% only the gap into bar 14 is more than twice the
+    ''' average: a scan from bar 12 on, as a chart's update runs it, finds that one measured gap,
+    ''' ending at bar 15, as the scan from the first bar does.
+    ''' </summary>
+    <Fact>
+    Public Sub RangedGapScanFindsTheGapsOfTheFullScan()
+        Dim afOHLC As New List(Of Single)
+        Dim fLow As Single = 10
+        For k As Integer = 0 To 15
+            afOHLC.AddRange(New Single() {fLow + 0.1F, fLow + 0.5F, fLow, fLow + 0.4F})
+            fLow = (fLow + 0.5F) * CSng(If(k = 13, 1.03, 1.01))
+        Next
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+        oDP.PointAndFigure = New CMadePnF(16, enuDirection.enuDirectionUp, 0)
+
+        Dim oPattern As CPatternBase = CreateObject("CyvoVio.CPatternGap")
+        oPattern.ParameterValue(5) = 5
+        Dim atFull() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, Nothing, Nothing, 0, 15)
+        Dim atRanged() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, Nothing, Nothing, 12, 15)
+
+        Assert.Single(atRanged)
+        Assert.Equal(New Date(2020, 1, 16), atRanged(0).dEndDate)
+        Assert.Equal("Measured Gap", atRanged(0).sDescription)
+        Assert.Equal(atFull.Where(Function(r) r.dEndDate >= New Date(2020, 1, 13)).Select(Function(r) r.dEndDate), atRanged.Select(Function(r) r.dEndDate))
+    End Sub
+
+    ''' <summary>
     ''' Bars whose bodies are 0.4 around the given midpoints (falling bars before the lowest
     ''' midpoint, rising ones from it), then one bar closing at fBreakClose; the true range is 1.
     ''' </summary>
