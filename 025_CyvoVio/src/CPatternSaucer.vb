@@ -200,7 +200,7 @@ Public Class CPatternSaucer
                         sVal = System.Math.Min(sVal, fV3)
                         sVal = System.Math.Min(sVal, fV4)
 
-                        If (oOTDP.ArrTBO(x) - oOTDP.ArrTBO(lVRec - 5) <= 5) And _
+                        If (oOTDP.ArrTBO(lVRec) - oOTDP.ArrTBO(lVRec - 5) <= 5) And _
                            Saucer(fVLong, sVal, sPeak, fP1, fP2, fP3, fP4, fV1, fV2, fV3, fV4, oDP.Close(lVRec)) Then
 
                             If fV3 <> fV2 Then
@@ -304,7 +304,7 @@ Public Class CPatternSaucer
                         sVal = System.Math.Min(sVal, fV4)
 
 
-                        If (oOTDP.ArrTBO(x) - oOTDP.ArrTBO(lVRec - 5) <= 5) And _
+                        If (oOTDP.ArrTBO(lVRec) - oOTDP.ArrTBO(lVRec - 5) <= 5) And _
                            Saucer(fVLong, sVal, sPeak, fP1, fP2, fP3, fP4, fV1, fV2, fV3, fV4, oDP.Close(lVRec)) Then
 
                             If fV3 <> fV2 Then
@@ -355,12 +355,12 @@ Public Class CPatternSaucer
                 With ptPatterns(i)
                     GetExtremes(oDP, .nStartRec, .nEndRec, sPrice2, sPrice1, nMaxIndex2, nMaxIndex1)
                     ReDim anXCoord(2)
-                    anXCoord(0) = CShort(.nStartRec)
-                    ' The midpoint is a floating division, and CShort rounds half to even, so
+                    anXCoord(0) = CInt(.nStartRec)
+                    ' The midpoint is a floating division, and CInt rounds half to even, so
                     ' records 10 and 15 give 12. The Low index below rounds the same way, which
-                    ' keeps the point on the line. Record numbers above 32767 make CShort throw.
-                    anXCoord(1) = CShort((.nStartRec + .nEndRec) / 2)
-                    anXCoord(2) = CShort(.nEndRec)
+                    ' keeps the point on the line.
+                    anXCoord(1) = CInt((.nStartRec + .nEndRec) / 2)
+                    anXCoord(2) = CInt(.nEndRec)
                     ReDim afYCoord(2)
                     afYCoord(0) = oDP.Low(.nStartRec)
                     afYCoord(1) = oDP.Low((.nStartRec + .nEndRec) / 2)
@@ -550,8 +550,9 @@ Public Class CPatternSaucer
                     fV1 = (oDP.Low(nV1) + oDP.High(nV1)) / 2
                     'Find only bounced that come from bottoms.
                     If (anZZPLong(n) < nV1) And (anZZVLong(n) <> -1) Then
+                        nP1 = anZZPLong(n)
+                        fP1 = (oDP.High(nP1) + oDP.Low(nP1)) / 2
                         nCon = anZZVLong(n)
-                        fP1 = (oDP.High(nCon) + oDP.Low(nCon)) / 2
                         fVLong = (oDP.Low(System.Math.Max(nP1, nCon)) + oDP.High(System.Math.Max(nP1, nCon))) / 2
                     Else
                         fP1 = 0 : fVLong = 0
