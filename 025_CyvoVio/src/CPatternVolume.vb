@@ -210,8 +210,8 @@ Public Class CPatternVolume
                 ' rise over nPrev - 2, nPrev - 1 and nPrev. The mean just after the spike must be
                 ' above the mean at nRecCount.
                 nPrev = nRecCount - CType(mafParamValue(2), Integer) - 1
-                ' The scan stops once the breakout bar plus the offset goes past NumRec.
-                If nRecCount + CType(mafParamValue(2), Integer) > oDP.NumRec Then Exit For
+                ' The scan stops once the breakout bar plus the offset goes past the last record.
+                If nRecCount + CType(mafParamValue(2), Integer) > oDP.NumRec - 1 Then Exit For
                 'now find the volume pattern
                 If adVolume(nPrev) > mafParamValue(7) * afMAAverageVolume(nPrev) And adVolume(nPrev) < (mafParamValue(8) * afMAAverageVolume(nPrev)) And afVolumePercentOverAvg(nPrev - 2) < afVolumePercentOverAvg(nPrev - 1) And afVolumePercentOverAvg(nPrev - 1) < afVolumePercentOverAvg(nPrev) And afVolumePercentOverAvg(nPrev + 1) > afVolumePercentOverAvg(nRecCount) Then
                     Dim fVolume As Single 'the volume ratio at the point (not the bar) of the pattern
