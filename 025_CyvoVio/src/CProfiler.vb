@@ -110,7 +110,7 @@ Public Class CProfiler
                     Err.Raise(vbObjectError + 514, "ExitEvent", "The exiting " & sEventName & " event does not have a start time.")
                 Else
                     ' Example: started at 100.25 and stopped at 100.75 adds 0.5 seconds.
-                    tProfile.dTotalTime = tProfile.dTotalTime + (dStopProfiler - tProfile.dStartTime)
+                    tProfile.dTotalTime = tProfile.dTotalTime + ((dStopProfiler - tProfile.dStartTime + 86400) Mod 86400)
                     ' Clearing the start makes a second stop without a new start raise an error.
                     tProfile.dStartTime = 0 ' reset the start time for this event
                     slResults.Item(sEventName & sParentName) = tProfile
@@ -206,8 +206,8 @@ Public Class CProfiler
                     End If
 
                 Next nCnt
-                ' Leaves the method, so Both yields only the subtotaled walk.
-                Exit Sub
+                ' Leaves the method only for Subtotaled; Both goes on to the sequential walk.
+                If nShow = enuShow.Subtotaled Then Exit Sub
             End If
 
             '// Print Sequential Information
