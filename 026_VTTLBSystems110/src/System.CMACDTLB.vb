@@ -74,8 +74,8 @@ Public Class CSystemMACDTLB
             fLongBelow = ParameterValue(mnSystemParms + 0)
             fShortAbove = ParameterValue(mnSystemParms + 1)
 
-            ' The vote line here is built from the high prices.
-            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrHigh, nFastPeriods, nSlowPeriods, afVoteLine) = False Then Exit Sub
+            ' The vote line here is built from the closing prices.
+            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrClose, nFastPeriods, nSlowPeriods, afVoteLine) = False Then Exit Sub
 
             'run the vote line patterns, then the filters
             aoVoteResults = RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, moTrendlines, moInd, afVoteLine)
@@ -118,7 +118,7 @@ Public Class CSystemMACDTLB
             If oDP.NumRec <= 0 Then Exit Sub
 
             ' Same input and periods as CreateSignals.
-            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrHigh, nFastPeriods, nSlowPeriods, afVoteLine) = False Then Exit Sub
+            If oIndicators.indMACD(0, oDP.NumRec, oDP.ArrClose, nFastPeriods, nSlowPeriods, afVoteLine) = False Then Exit Sub
 
             'run the vote line patterns, then the filters
             aoVoteResults = RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, moTrendlines, moInd, afVoteLine)
