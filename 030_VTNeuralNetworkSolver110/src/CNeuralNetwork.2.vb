@@ -101,6 +101,7 @@ Partial Public Class CNeuralNetwork
           dtTable = Nothing
         End If
       Catch
+        bSuccess = False
       End Try
 
       LoadNetworkStatistics = bSuccess
@@ -123,6 +124,7 @@ Partial Public Class CNeuralNetwork
     Dim nRow, nCol As Integer
     Dim bLongInfo, bShortInfo, bLongGrid, bShortGrid, bLongData, bShortData As Boolean
     Dim dStartDate, dEndDate As Date
+    Dim bLoaded As Boolean = True
     Dim sNativeInfo As String = String.Empty
 
     Try
@@ -223,6 +225,8 @@ Partial Public Class CNeuralNetwork
 
               dtTable = oConn.GetDataTable(sSQL, sTable)
               If dtTable Is Nothing Then
+                oConn.Close()
+                oConn.Dispose()
                 LoadNetwork = False
                 Exit Function
               End If
@@ -246,6 +250,8 @@ Partial Public Class CNeuralNetwork
 
             dtTable = oConn.GetDataTable(sSQL, sTable)
             If dtTable Is Nothing Then
+              oConn.Close()
+              oConn.Dispose()
               LoadNetwork = False
               Exit Function
             End If
@@ -268,6 +274,8 @@ Partial Public Class CNeuralNetwork
 
             dtTable = oConn.GetDataTable(sSQL, sTable)
             If dtTable Is Nothing Then
+              oConn.Close()
+              oConn.Dispose()
               LoadNetwork = False
               Exit Function
             End If
@@ -312,6 +320,8 @@ Partial Public Class CNeuralNetwork
 
             dtTable = oConn.GetDataTable(sSQL, sTable)
             If dtTable Is Nothing Then
+              oConn.Close()
+              oConn.Dispose()
               LoadNetwork = False
               Exit Function
             End If
@@ -347,13 +357,15 @@ Partial Public Class CNeuralNetwork
         End If
 
       Catch
+        ResetNetwork()
+        bLoaded = False
       End Try
 
       oConn.Close()
       oConn.Dispose()
 
-      ' Errors inside the inner Try are not reported, so reaching this line always returns True.
-      LoadNetwork = True
+      ' Errors inside the inner Try reset the network and return False.
+      LoadNetwork = bLoaded
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -404,15 +416,17 @@ Partial Public Class CNeuralNetwork
       oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
       oConn.Open()
 
-      ' Each Create routine returns early when its table exists, so tables already present are
-      ' left as they are.
-      If Not bHasInfoTable Then
-        Call CreateAllTables(oConn, bLong, sUniqueID)
-      End If
-      Call SaveNetworkData(oConn, bLong, sUniqueID, sSymbol, dEndDate, nIndividual, bHasInfoTable, nNoOfIterations)
-
-      oConn.Close()
-      oConn.Dispose()
+      Try
+        ' Each Create routine returns early when its table exists, so tables already present are
+        ' left as they are.
+        If Not bHasInfoTable Then
+          Call CreateAllTables(oConn, bLong, sUniqueID)
+        End If
+        Call SaveNetworkData(oConn, bLong, sUniqueID, sSymbol, dEndDate, nIndividual, bHasInfoTable, nNoOfIterations)
+      Finally
+        oConn.Close()
+        oConn.Dispose()
+      End Try
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
