@@ -197,9 +197,9 @@ Partial Public Class CNeuralNetwork
                     For nNeuron = 0 To manBins(nInput) - 1
                         sValues = NumericToUS(nNeuron + 1) & ", " & AddNecessaryFields(sSymbol, dEndDate, nIndividual)
                         With matVariableStats(nInput)
-                            sValues &= .afAvg(nNeuron) & ", " & .afMax(nNeuron) & ", " & .afMin(nNeuron) & ", " & _
-                            .afBinHigh(nNeuron) & ", " & .afBinLow(nNeuron) & ", " & .afMedian(nNeuron) & ", " & .afQuartileDown(nNeuron) & ", " & _
-                            .afQuartileUp(nNeuron) & ", " & .afStDev(nNeuron) & ", " & .anSamples(nNeuron)
+                            sValues &= NumericToUS(.afAvg(nNeuron)) & ", " & NumericToUS(.afMax(nNeuron)) & ", " & NumericToUS(.afMin(nNeuron)) & ", " & _
+                            NumericToUS(.afBinHigh(nNeuron)) & ", " & NumericToUS(.afBinLow(nNeuron)) & ", " & NumericToUS(.afMedian(nNeuron)) & ", " & NumericToUS(.afQuartileDown(nNeuron)) & ", " & _
+                            NumericToUS(.afQuartileUp(nNeuron)) & ", " & NumericToUS(.afStDev(nNeuron)) & ", " & NumericToUS(.anSamples(nNeuron))
                         End With
 
                         sSql = "INSERT INTO [" & sTable & "] VALUES(" & sValues & ")"
@@ -245,9 +245,10 @@ Partial Public Class CNeuralNetwork
     ''' </summary>
     Public Shared Sub DeleteNetwork(ByVal sPath As String, ByVal sUniqueID As String, ByVal bLong As Boolean, ByVal bResume As Boolean)
         Dim sThisProc As String = ""
+        Dim oConn As CADOConnection = Nothing
         
         Try
-            Dim oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
+            oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             Dim sTable As String, nStat As Integer
             
             oConn.Open()
@@ -283,9 +284,12 @@ Partial Public Class CNeuralNetwork
             
             oConn.Close()
             oConn.Dispose()
+            oConn = Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+        Finally
+            If oConn IsNot Nothing Then oConn.Dispose()
         End Try
     End Sub
     
@@ -314,6 +318,8 @@ Partial Public Class CNeuralNetwork
                               ByRef bLong As Boolean, ByRef bShort As Boolean, ByRef sResultLong As String, ByRef sResultShort As String, _
                               ByVal oLongNN As CNeuralNetwork, ByVal oShortNN As CNeuralNetwork)
         Dim sThisProc As String = ""
+        Dim oIni As CIni = Nothing
+        Dim oADOXDB As dao.Database = Nothing
         Try
             Dim oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;" + _
                                             "Jet OLEDB:Compact Without Replica Repair=False;" + _
@@ -387,8 +393,7 @@ Partial Public Class CNeuralNetwork
                                   fShortFinalEpochCertainty, fShortFinalValidationCertainty, fShortFinalGeneralizationCertainty)
             End If
 
-            Dim oIni As New CIni(sPath, sUniqueID)
-            Dim oADOXDB As dao.Database
+            oIni = New CIni(sPath, sUniqueID)
             ' DAO OpenDatabase with Exclusive = False and ReadOnly = True. It is used only to read
             ' the TableDefs LastUpdated time of the input layer table.
             oADOXDB = goDBEngine.OpenDatabase(sPath, False, True)
@@ -468,6 +473,7 @@ Partial Public Class CNeuralNetwork
             End If
             
             oADOXDB.Close()
+            oADOXDB = Nothing
 
             If Not bLong And Not bShort Then
                 sResultLong = ZenveLor.TL("No networks for this NN Score block were trained yet.")
@@ -492,9 +498,13 @@ Partial Public Class CNeuralNetwork
             End If
             
             oIni.Dispose()
+            oIni = Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+        Finally
+            If oADOXDB IsNot Nothing Then oADOXDB.Close()
+            If oIni IsNot Nothing Then oIni.Dispose()
         End Try
     End Sub
 #End Region
