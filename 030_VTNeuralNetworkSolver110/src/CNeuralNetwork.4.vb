@@ -315,7 +315,11 @@ Partial Public Class CNeuralNetwork
         End If
 
         dsTemp = oConn.GetDataTable(sSQL, sTableName)
-        If dsTemp Is Nothing Then Exit Sub
+        If dsTemp Is Nothing Then
+            oConn.Close()
+            oConn.Dispose()
+            Exit Sub
+        End If
 
         For n = 0 To dsTemp.Rows.Count - 1
             'need to look at this array - if bLong = TRUE then look at long time iteration, else look at short
@@ -477,7 +481,11 @@ Partial Public Class CNeuralNetwork
                 'Retrieve the symbols data into our DataTable
                 tblDoc = oConn.GetDataTable(sSQL, sTableName)
 
-                If tblDoc Is Nothing Then Return 0
+                If tblDoc Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
+                    Return 0
+                End If
 
                 ' Keeps only the last row's Epoch, which the ascending sort makes the highest.
                 For n = 0 To tblDoc.Rows.Count - 1
@@ -538,7 +546,11 @@ Partial Public Class CNeuralNetwork
             'Retrieve the symbols data into our DataTable
             oDS = oConn.GetDataTable(sSQL, sTableName)
 
-            If oDS Is Nothing Then Exit Sub
+            If oDS Is Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+                Exit Sub
+            End If
 
             ' Set the individual information's certainty to the
             ' value found in the table and increment variables
