@@ -535,7 +535,12 @@ Partial Public Class CNeuralNetwork
 
         'Compute standard deviation as normal
         For nRecord = 0 To nNumRecs - 1
-            fSumSquares = fSumSquares + ((afTarget(nRecord) - fErrorMean) ^ 2)
+            For i = 0 To mnNumInputs - 1
+                afInputs(i) = afDataSet(nRecord, i)
+            Next
+
+            fError = afTarget(nRecord) - RunNetwork(afInputs)
+            fSumSquares = fSumSquares + ((fError - fErrorMean) ^ 2)
         Next
 
         ' With fewer than two records the spread stays zero, and both bounds equal the mean error.
