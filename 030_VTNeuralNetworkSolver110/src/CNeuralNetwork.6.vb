@@ -241,7 +241,7 @@ Partial Public Class CNeuralNetwork
             End If
 
             ' Update mulwih1 & mulwih2 (copy 1 to 2)
-            mafWih_2 = CType(mafWih_1.Clone(), Double(,))
+            If bClone Then mafWih_2 = CType(mafWih_1.Clone(), Double(,))
             mafWih_1 = CType(mafWih.Clone(), Double(,))
 
             ' Update mulwih (input)
@@ -482,6 +482,7 @@ Partial Public Class CNeuralNetwork
                                      ByVal sSymbol As String, ByVal dStartDate As Date, ByVal dEndDate As Date, _
                                      ByVal nIndividual As Integer) As Integer
         Dim sLoc As String = ""
+        Dim oDst As CADOConnection = Nothing
 
         Try
             Dim abRetVal() As Boolean
@@ -491,8 +492,6 @@ Partial Public Class CNeuralNetwork
             Dim nRowData As Integer
             Dim nInternalValidationSamples As Integer
             Dim nInternalGeneralizationSamples As Integer
-
-            Dim oDst As CADOConnection
 
             oDst = New CADOConnection( _
                  "Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
@@ -535,6 +534,7 @@ Partial Public Class CNeuralNetwork
                 oDst.ExecuteNonQuery("UPDATE [" & sTableName & "] SET [Use] = 1" & sCriteria)
                 oDst.Close()
                 oDst.Dispose()
+                oDst = Nothing
                 Return nSize
             End If
 
@@ -631,6 +631,7 @@ Partial Public Class CNeuralNetwork
                 ' Indicate training set size:
                 oDst.Close()
                 oDst.Dispose()
+                oDst = Nothing
 
                 PartitionDataSet = (nNumSamples - nInternalValidationSamples - nInternalGeneralizationSamples)
             Catch ex As System.OutOfMemoryException
@@ -642,6 +643,8 @@ Partial Public Class CNeuralNetwork
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Finally
+            If oDst IsNot Nothing Then oDst.Dispose()
         End Try
     End Function
 
