@@ -413,13 +413,13 @@ Partial Public Class CNeuralNetwork
 		sSQL = sSQL & IIf(sWHERE.Length = 0, " WHERE ", " AND ") & "USE = 1"
 		If fBinLow = fBinHigh Then
 
-			sSQL = sSQL & " AND Input" & nVariable & " = " & fBinHigh
+			sSQL = sSQL & " AND Input" & nVariable & " = " & fBinHigh.ToString("R", System.Globalization.CultureInfo.InvariantCulture)
 
 		Else
 
       ' An infinite bound leaves that side of the range open.
-      If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " > " & fBinLow
-      If Not Single.IsPositiveInfinity(fBinHigh) Then sSQL = sSQL & " AND Input" & nVariable & " <= " & fBinHigh
+      If Not Single.IsNegativeInfinity(fBinLow) Then sSQL = sSQL & " AND Input" & nVariable & " >= " & fBinLow.ToString("R", System.Globalization.CultureInfo.InvariantCulture)
+      If Not Single.IsPositiveInfinity(fBinHigh) Then sSQL = sSQL & " AND Input" & nVariable & " <= " & fBinHigh.ToString("R", System.Globalization.CultureInfo.InvariantCulture)
 
 		End If
 

@@ -90,4 +90,55 @@ Public Class NeuralNetworkTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' A data-mining network of one input 1 to 20, whose target is 10 on odd inputs and 0 on even
+    ''' ones: ten bins of two inputs each, so every bin holds one 10 and one 0 around its average 5.
+    ''' The statistics the post-training analyzer reads back count both rows of each bin, the one at
+    ''' the bin's low bound too: a spread of Sqrt(25 + 25) and quartiles 0 and 10.
+    ''' </summary>
+    <Fact>
+    Public Sub DataMiningBinsKeepTheirLowestInput()
+        Dim sPath As String = NewStrategy()
+        Dim afInputs(0, 19) As Single
+        Dim afTarget(19) As Single
+        For nRec As Integer = 0 To 19
+            afInputs(0, nRec) = nRec + 1
+            afTarget(nRec) = If(nRec Mod 2 = 0, 10, 0)
+        Next
+        StoreSamples(sPath, afInputs, afTarget)
+        Dim anTypes() As Integer = {3}
+
+        Dim oLong As CNeuralNetwork = NewNetwork(sPath)
+        oLong.Inputs = 1
+        oLong.DataMining = True
+        Dim oShort As CNeuralNetwork = NewNetwork(sPath)
+        oShort.Inputs = 0
+        Dim oRun As New frmNNRun
+        oRun.Show()
+        oRun.Run(ID, Nothing, Nothing, oLong, oShort, anTypes, anTypes, True)
+        oRun.Dispose()
+
+        ' As the post-training analyzer (frmBlockScoreAnalysis) reads them.
+        Dim oNN As CNeuralNetwork = NewNetwork(sPath)
+        oNN.Inputs = 1
+        oNN.DataMining = True
+        oNN.SetBinArray(anTypes)
+        Using oConn As New VelnoMex.CADOConnection(JET & sPath)
+            oConn.Open()
+            Assert.True(oNN.LoadNetworkStatistics(oConn, True, ID, Nothing, Date.Today, 0))
+        End Using
+        With oNN.matVariableStats(0)
+            Assert.Equal(10, .anSamples.Length)
+            For nBin As Integer = 0 To 9
+                Assert.Equal(2, .anSamples(nBin))
+                Assert.Equal(2 * nBin + 1, .afBinLow(nBin))
+                Assert.Equal(2 * nBin + 2, .afBinHigh(nBin))
+                Assert.Equal(5, .afAvg(nBin))
+                Assert.Equal(Math.Sqrt(50), .afStDev(nBin), 4)
+                Assert.Equal(0, .afQuartileDown(nBin))
+                Assert.Equal(10, .afQuartileUp(nBin))
+            Next
+        End With
+    End Sub
+
 End Class
