@@ -127,6 +127,7 @@ Partial Public Class CNeuralNetwork
             sDataTable = sUniqueID & CStr(IIf(bLong, LONG_DATA_TABLE, SHORT_DATA_TABLE))
 
             db.Open()
+            Try
             If Not db.TableExists(sDataTable) Then
                 lNumSamples = 0
             Else
@@ -159,8 +160,10 @@ Partial Public Class CNeuralNetwork
                 End If
             End If
 
+            Finally
             db.Close()
             db.Dispose()
+            End Try
 
             GetDataSet = lNumSamples
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -169,7 +172,7 @@ Partial Public Class CNeuralNetwork
     End Function
 
     ''' <summary>
-    ''' Not wrapped in Try, so database and conversion errors reach the caller. Returns the number
+    ''' Has no Catch, so database and conversion errors reach the caller. Returns the number
     ''' of rows copied, or 0 when GetDataTable returns Nothing.
     ''' </summary>
     Private Function GetSortedData(sUniqueID As String, ByRef afData() As Single, ByRef afTarget() As Single, bLong As Boolean, sSymbol As String, dStartDate As Date, dEndDate As Date, nIndividual As Integer, nVariable As Integer) As Integer
@@ -193,6 +196,7 @@ Partial Public Class CNeuralNetwork
         sTarget = "Target"
 
         db.Open()
+        Try
 
         sDataTable = sUniqueID & CStr(IIf(bLong, LONG_DATA_TABLE, SHORT_DATA_TABLE))
 
@@ -230,8 +234,10 @@ Partial Public Class CNeuralNetwork
             rsM.Dispose()
             rsM = Nothing
         End If
+        Finally
         db.Close()
         db.Dispose()
+        End Try
 
         ' After a completed For loop, i equals lNumSamples. When no table is returned, i is still
         ' 0.
@@ -265,7 +271,7 @@ Partial Public Class CNeuralNetwork
                     ' least mnNumInputs values.
                     For j = 0 To mnNumInputs - 1
                         'Long data table or short data tables
-                        afInputs(j) = CSng(IIf(bLong, afDataSetLong(lDataIndex, j), afDataSetShort(lDataIndex, j)))
+                        afInputs(j) = CSng(If(bLong, afDataSetLong(lDataIndex, j), afDataSetShort(lDataIndex, j)))
                     Next j
                     If bLong Then
                         afOutputIndiLong(i) = CSng(Me.RunNetwork(afInputs))
