@@ -207,9 +207,9 @@ Imports VelnoMex.clsRegression
     Protected Sub GetObjectData(ByVal oData As SerializationInfo, _
       ByVal oContext As StreamingContext) Implements ISerializable.GetObjectData
         ' Add the properties to serialize.
-        oData.AddValue("mafWih", mafWih, GetType(Single(,)))
-        oData.AddValue("mafWhh", mafWhh, GetType(Single(,)))
-        oData.AddValue("mafWho", mafWho, GetType(Single()))
+        oData.AddValue("mafWih", mafWih, GetType(Double(,)))
+        oData.AddValue("mafWhh", mafWhh, GetType(Double(,)))
+        oData.AddValue("mafWho", mafWho, GetType(Double()))
         oData.AddValue("mbExtraLayer", mbExtraLayer, GetType(Boolean))
         
         oData.AddValue("mnNumInputs", mnNumInputs, GetType(Short))
@@ -223,7 +223,7 @@ Imports VelnoMex.clsRegression
         oData.AddValue("mfOutlierStDev", mfOutlierStDev, GetType(Single))
 
         oData.AddValue("mabPerf", mabPerf, GetType(Boolean()))
-        oData.AddValue("mafGrid", mafGrid, GetType(Single(,)))
+        oData.AddValue("mafGrid", mafGrid, GetType(Double(,)))
         oData.AddValue("mafCertainty", mafCertainty, GetType(Single()))
         oData.AddValue("mafCertaintyValidation", mafCertaintyValidation, GetType(Single()))
         oData.AddValue("mafCertaintyGeneralization", mafCertaintyGeneralization, GetType(Single()))
@@ -542,6 +542,8 @@ Imports VelnoMex.clsRegression
                 Next i
 
                 bOK = bOK And (nCol > 0)
+            Else
+                bOK = True
             End If
 
             'Handle Stats now
