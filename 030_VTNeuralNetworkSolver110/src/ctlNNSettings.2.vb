@@ -412,7 +412,7 @@ Partial Public Class ctlNNSettings
             txtBarsPriorTo.Enabled = (optCustomDate.Checked)
             ' The last date can be edited only for a custom date, and only when mdelAddParam is
             ' not set.
-            txtLastDate.Enabled = (optCustomDate.Checked And (Not mdelAddParam Is Nothing))
+            txtLastDate.Enabled = (optCustomDate.Checked And (mdelAddParam Is Nothing))
             mbDirty = True
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
