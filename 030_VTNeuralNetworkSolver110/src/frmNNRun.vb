@@ -71,7 +71,7 @@ Public Class frmNNRun
 
         Try
 
-            If MsgBox(TL("The training process is not over.  Do you want to stop and save the current network?"), MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, TL("Stop Training")) = MsgBoxResult.Ok Then
+            If MsgBox(TL("The training process is not over.  Do you want to stop and save the current network?"), MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, TL("Stop Training")) = MsgBoxResult.Ok Then
 
                 sbMainStatus.Panels(0).Text = TL("Wait please...")
                 sbMainStatus.Panels(1).Text = TL("")
@@ -183,6 +183,7 @@ Public Class frmNNRun
                 ' events. Negative part differences cancel across a rollover. For example,
                 ' 10:59:50.000 to 11:00:20.500 gives 60 - 59 - 0.5 + 0.0083 = 0.508 minutes.
                 mfTicksPerEpoch = CSng(((Date.Now.Hour - mdStartHour) * 60) + (Date.Now.Minute - mdStartMin) + ((Date.Now.Second - mdStartSec) / 60) + ((Date.Now.Millisecond - mdStartMS) / 60000))
+                If mfTicksPerEpoch < 0 Then mfTicksPerEpoch += 1440
             End If
 
             ' Timing and the curve start at epoch 2, because mfTicksPerEpoch is not known before
