@@ -761,6 +761,7 @@ Public Class CFixConnection
                sMessageFIXString = BytesToString(abMessage, 0, nNumberRead)
 
                If mbPolicySilverlight Then
+                  dTCPTime = Now
                   oMsg = New CMessageA_Logon(enuSendTo.enuConnection, ConnectionID, False, 0, sMessageFIXString)
                   oMsg.TCPTime = dTCPTime 'used for setting CMessage.GATEWAY_READY_TIME during login processing (happens when CMessageA.IsSilverlightRequest)
                Else
