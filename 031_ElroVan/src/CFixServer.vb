@@ -105,6 +105,7 @@ Partial Public Class CFixServer
     Private mlHistID As Long
 
     Private mbSkipSendingMessage As Boolean
+    Private mbLogonResetSeq As Boolean
 
     Private moFuturesSymbolsLock As ReaderWriterLockSlim
     Private mcolFuturesSymbols As Dictionary(Of String, CFixFuturesSymbol)
@@ -362,7 +363,13 @@ Partial Public Class CFixServer
                     '---Now we have the messages, send them
                     Do While moTransferTemp.Count > 0
                         oMsg = moTransferTemp.Dequeue
-                        BroadcastMessage(oMsg)
+                        Try
+                            BroadcastMessage(oMsg)
+                        Catch ex As Exception
+                            If moLog IsNot Nothing Then
+                                moLog.AddMsgToLog(ex, "", msConfigName, True, False)
+                            End If
+                        End Try
                     Loop
 
                 End If
@@ -371,8 +378,7 @@ Partial Public Class CFixServer
                 moTransferSignal.WaitOne(25) ' relatively quick too
 
             Catch ex As Exception
-                ' The exception is logged and the loop goes on. Messages still in moTransferTemp
-                ' are not retried; the next pass builds a fresh copy.
+                ' The exception is logged and the loop goes on.
                 If moLog IsNot Nothing Then
                     moLog.AddMsgToLog(ex, "", msConfigName, True, False)
                 End If
@@ -655,9 +661,9 @@ Partial Public Class CFixServer
                     'FILLS FROM USER 102/DEMO LOG ON TO APPEAR IN USER 101
                     If mbMaster = True Then
                         If TypeOf (oMsg) Is CMessage8_ExecutionReport Then
-                            GoTo SkipSendingMsg
+                            GoTo SkipSendingMsg2
                         ElseIf TypeOf (oMsg) Is CMessage9_OrderCancelReject Then
-                            GoTo SkipSendingMsg
+                            GoTo SkipSendingMsg2
                         End If
                     End If
                     If TypeOf (oMsg) Is CMessageC_EMail Then
@@ -1314,6 +1320,7 @@ SkipSendingMsg2:
             If msPassword.Length = 0 Then
                 SendLogonMsg(oConnection, "", bValidConnect)
             Else
+                mbLogonResetSeq = bValidConnect
                 oConnection.SendMsg(New CMessageC_EMail(CMessage.enuSendTo.enuConnection, oConnection.ConnectionID, "Encryption", Now.ToString), mbGXisIB)
             End If
 
@@ -1369,8 +1376,8 @@ SkipSendingMsg2:
             'Change the state to indicate that encryption should be done and then send the next message in clear - this indicates that all
             'remaining messages need to be encrypted.
             Connection.SecureSSL = True
-            ' The Logon is sent without asking the peer to reset sequence numbers.
-            SendLogonMsg(Connection, sClientComputerName, False)
+            ' The Logon asks the peer to reset sequence numbers when Connect reset them.
+            SendLogonMsg(Connection, sClientComputerName, mbLogonResetSeq)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
@@ -1561,6 +1568,7 @@ SkipSendingMsg2:
         Dim oMsg As CFixLogMessage
         Dim dTime As Date
         Dim sLogFilePath As String
+        Dim bFinalPass As Boolean
 
         Do
             Try
@@ -1650,7 +1658,12 @@ SkipSendingMsg2:
                 End If
                 System.Threading.Thread.Sleep(100)
             End Try
-        Loop Until mbExit
+            If bFinalPass Then Exit Do
+            If mbExit Then
+                bFinalPass = True
+                bJustSignaled = True
+            End If
+        Loop
     End Sub
 
     ''' <summary>
