@@ -46,11 +46,12 @@ Partial Public Class CAnalyze
                 oSetupData = New CSetupData(sStrategy)
                 matPCS(nPC).colSetupData.Add(sStrategy, oSetupData)
             End If
-            ' Dirty reflects only this call. Storing the same text again clears it, even if an
-            ' earlier call had set it.
-            oSetupData.Dirty = (oSetupData.Data <> sSetupData)
+            ' Dirty stays set until it is cleared through DirtySetup, so storing the same text
+            ' again leaves it set. The return value reflects only this call.
+            Dim bChanged As Boolean = (oSetupData.Data <> sSetupData)
+            oSetupData.Dirty = oSetupData.Dirty OrElse bChanged
             oSetupData.Data = sSetupData
-            Return oSetupData.Dirty
+            Return bChanged
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
