@@ -76,14 +76,17 @@ Public Class CIndicatorGAValue
             ";Mode=Share Deny None" &
             ";Persist Security Info=False" &
             ";Data Source=" & sStrategyFile)
-         oDBConnection.Open()
+         Try
+            oDBConnection.Open()
 
-         ' Either rules table is enough, so a block trained on only one side still passes.
-         bDataExists = oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-L") OrElse
-                       oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-S")
+            ' Either rules table is enough, so a block trained on only one side still passes.
+            bDataExists = oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-L") OrElse
+                          oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-S")
 
-         oDBConnection.Close()
-         oDBConnection.Dispose()
+            oDBConnection.Close()
+         Finally
+            oDBConnection.Dispose()
+         End Try
 
          If Not bDataExists Then
             sErrorDescription = String.Format("GA Signals block not trained.")
