@@ -75,14 +75,17 @@ Public Class CIndicatorGARules
             ";Mode=Share Deny None" &
             ";Persist Security Info=False" &
             ";Data Source=" & sStrategyFile)
-         oDBConnection.Open()
+         Try
+            oDBConnection.Open()
 
-         ' Either rules table is enough, so a block trained on only one side still passes.
-         bDataExists = oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-L") OrElse
-                       oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-S")
+            ' Either rules table is enough, so a block trained on only one side still passes.
+            bDataExists = oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-L") OrElse
+                          oDBConnection.TableExists(oGACheck.UniqueID & "_Rules-S")
 
-         oDBConnection.Close()
-         oDBConnection.Dispose()
+            oDBConnection.Close()
+         Finally
+            oDBConnection.Dispose()
+         End Try
 
          If Not bDataExists Then
             sErrorDescription = String.Format("GA Signals block not trained.")
@@ -219,7 +222,8 @@ Public Class CIndicatorGARules
          ' Reload when nothing is cached or the file's write time differs from the cached stamp,
          ' so a retrained strategy is picked up on the next call.
          If oBlock Is Nothing OrElse dtLastWrite <> dtStrategyDate Then
-            If moGABlock IsNot Nothing Then moGABlock.Dispose()
+            ' The previous block may still be held by other indicators through the cache, so it
+            ' is not disposed here.
             moGABlock = New CBlockGASignals
             moGABlock.UniqueID = sGAName
             moGABlock.LoadSettings(sStrategyPath, "", "", "")
