@@ -49,10 +49,14 @@ Public Class CIndicatorCBScore
                 End If
                 ' A trained block has saved its long or its short matrix.
                 Dim oDB As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Mode=Share Deny None;Persist Security Info=False;Data Source=" & sStrategyFilename)
-                oDB.Open()
-                Dim bTrained As Boolean = oDB.TableExists(BlockID() & "_Matrix-L") OrElse oDB.TableExists(BlockID() & "_Matrix-S")
-                oDB.Close()
-                oDB.Dispose()
+                Dim bTrained As Boolean
+                Try
+                    oDB.Open()
+                    bTrained = oDB.TableExists(BlockID() & "_Matrix-L") OrElse oDB.TableExists(BlockID() & "_Matrix-S")
+                    oDB.Close()
+                Finally
+                    oDB.Dispose()
+                End Try
                 If Not bTrained Then
                     sErrorDescription = "Consensus block not trained."
                     Return False
