@@ -182,9 +182,7 @@ Public Class CDrawAlert
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                ' Reports an active press on a part of the line (mnSelect, cleared by MouseUp),
-                ' not the mbSelected flag the setter writes.
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -475,6 +473,7 @@ Public Class CDrawAlert
             oFrm.Text = TL("Alert Settings")
             oFrm.ShowDialog()
             DoSettings = oFrm.SettingsChanged
+            oFrm.Dispose()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
