@@ -260,9 +260,7 @@ Public Class CDrawFulcrum
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try
-				' The getter reports the drag or hit target in mnSelect. The setter tracks
-				' mbSelected, which decides whether marks are drawn.
-				Selected = mnSelect <> enuSelect.enuSelectNone
+				Selected = mbSelected
 			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
@@ -722,6 +720,7 @@ Public Class CDrawFulcrum
 			oSettings.Initialize(Me, moPCD)
 			oSettings.ShowDialog()
 			DoSettings = oSettings.SettingsChanged
+			oSettings.Dispose()
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
