@@ -620,7 +620,7 @@ Public Class CDrawRegressionChannel
 
             Try
 
-                Selected = (mnSelect <> enuSelect.enuSelectNone)
+                Selected = mbSelected
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
@@ -797,6 +797,7 @@ Public Class CDrawRegressionChannel
 
             oSet.ShowDialog()
             DoSettings = oSet.SettingsChanged
+            oSet.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
