@@ -353,9 +353,8 @@ Public Class CPatternCandleCA : Inherits CPatternBase
                 ' The rectangle spans the highest high and lowest low over the pattern's bars.
                 ' The returned bar indexes are not used.
                 Call GetExtremes(oDP, atPattern(nIndex).nStartRec, atPattern(nIndex).nEndRec, sngHi, sngLo, nHiIndex, nLoIndex)
-                ' Only the color depends on direction here; style and width always use entry
-                ' 0.
-                oPlot.PlotPriceEngulfRect(atPattern(nIndex).nStartRec, atPattern(nIndex).nEndRec, sngLo, sngHi, manLineColor(nDir), manLineStyle(0), manLineWidth(0))
+                ' Color, style and width all depend on direction, as in PlotSpecificPattern.
+                oPlot.PlotPriceEngulfRect(atPattern(nIndex).nStartRec, atPattern(nIndex).nEndRec, sngLo, sngHi, manLineColor(nDir), manLineStyle(nDir), manLineWidth(nDir))
             Next
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
