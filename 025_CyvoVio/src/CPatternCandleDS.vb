@@ -334,9 +334,8 @@ Public Class CPatternCandleDS
                 ' The rectangle spans the lowest low and highest high between the pattern's start
                 ' and end records.
                 GetExtremes(oDP, atData(i).nStartRec, atData(i).nEndRec, nLow, nHigh, nHighBar, nLowBar)
-                ' Only the colour changes with direction here. Style and width always come from
-                ' entry 0.
-                oPlot.PlotPriceEngulfRect(atData(i).nStartRec, atData(i).nEndRec, nHigh, nLow, manLineColor(nBullBearInd), manLineStyle(0), manLineWidth(0))
+                ' Colour, style and width all change with direction, as in PlotSpecificPattern.
+                oPlot.PlotPriceEngulfRect(atData(i).nStartRec, atData(i).nEndRec, nHigh, nLow, manLineColor(nBullBearInd), manLineStyle(nBullBearInd), manLineWidth(nBullBearInd))
             Next i
 
             '-----------------------------------------------------------------------
