@@ -330,9 +330,8 @@ Public Class CPatternCandleEL
                     ' The rectangle height comes from the lowest low and highest high across
                     ' the pattern's bars.
                     modPatternUtils.GetExtremes(oDP, .nStartRec, .nEndRec, dblLo, dblHi, nLoIndex, nHiIndex)
-                    ' Only the colour follows the direction here; style and width always use
-                    ' entry 0.
-                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, dblHi, dblLo, manLineColor(nColor), manLineStyle(0), manLineWidth(0))
+                    ' Colour, style and width all follow the direction, as in PlotSpecificPattern.
+                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, dblHi, dblLo, manLineColor(nColor), manLineStyle(nColor), manLineWidth(nColor))
                 End With
             Next
         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
