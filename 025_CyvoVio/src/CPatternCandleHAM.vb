@@ -339,13 +339,13 @@ Public Class CPatternCandleHAM
                 With tPattern(nIndex)
 
                     ' Colour index 1 is used for the Positive direction. Every other direction
-                    ' uses index 0. Line style and width here always use index 0.
+                    ' uses index 0. Line style and width follow the same index.
                     nColor = CInt(IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0))
                     ' The rectangle spans the highest high and lowest low from the pattern's start
                     ' record to its end record.
                     GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nHighRec, nLowRec)
 
-                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nColor), manLineStyle(0), manLineWidth(0))
+                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nColor), manLineStyle(nColor), manLineWidth(nColor))
 
                 End With
             Next nIndex
