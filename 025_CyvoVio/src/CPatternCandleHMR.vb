@@ -371,10 +371,9 @@ Public Class CPatternCandleHMR
                 ' The rectangle's vertical extent is the lowest and highest price over the
                 ' pattern's bars.
                 GetExtremes(oDP, atPatterns(nI).nStartRec, atPatterns(nI).nEndRec, fMax, fMin, nHigh, nLow)
-                ' Here only the colour depends on direction, and style and width always use entry
-                ' 0. PlotSpecificPattern indexes all three by nColor.
+                ' Colour, style and width all depend on direction, as in PlotSpecificPattern.
                 oPlot.PlotPriceEngulfRect(atPatterns(nI).nStartRec, atPatterns(nI).nEndRec, fMin, fMax,
-                        manLineColor(nColor), manLineStyle(0), manLineWidth(0))
+                        manLineColor(nColor), manLineStyle(nColor), manLineWidth(nColor))
             Next
 
         Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
