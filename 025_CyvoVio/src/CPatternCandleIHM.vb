@@ -277,7 +277,7 @@ Public Class CPatternCandleIHM
                     nIndex = IIf(.nDirection = CPatternBase.enuSignalSign.enuLong, 1, 0)
                     modPatternUtils.GetExtremes(oDP, .nStartRec, .nEndRec, fHigh, fLow, nEndIndex, nStartIndex)
 
-                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nIndex), manLineStyle(0), manLineWidth(0))
+                    oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fLow, fHigh, manLineColor(nIndex), manLineStyle(nIndex), manLineWidth(nIndex))
                 End With
             Next
 
