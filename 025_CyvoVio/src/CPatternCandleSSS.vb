@@ -432,13 +432,13 @@ End Try
 
         For i = 0 To nPatterns.Length - 1
             With nPatterns(i)
-                ' Positive signals map to index 1 and every other sign maps to 0. Only the colour
-                ' follows direction here; style and width always come from slot 0.
+                ' Positive signals map to index 1 and every other sign maps to 0. Colour, style
+                ' and width all follow direction.
                 nDirection = CInt(IIf(.nDirection = enuSignalSign.enuLong, 1, 0))
                 ' Fills fLow and fHigh with the price extremes over the pattern's records, so the
                 ' rectangle encloses the whole formation.
                 GetExtremes(oDP, .nStartRec, .nEndRec, fLow, fHigh, nExtremeLow, nExtremeHigh)
-                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fHigh, fLow, manLineColor(nDirection), manLineStyle(0), manLineWidth(0))
+                oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, fHigh, fLow, manLineColor(nDirection), manLineStyle(nDirection), manLineWidth(nDirection))
             End With
 
         Next i
