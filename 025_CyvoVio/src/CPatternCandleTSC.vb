@@ -250,8 +250,8 @@ Public Class CPatternCandleTSC : Inherits CPatternBase
                 ' GetExtremes writes the maximum before the minimum, while PlotPriceEngulfRect
                 ' takes the minimum first; keep that order when editing.
                 GetExtremes(oDP, tFindAllPatterns(i).nStartRec, tFindAllPatterns(i).nEndRec, sngMaxY, sngMinY, nTmp1, nTmp2)
-                ' Only the colour follows direction here; style and width always use entry 0.
-                oPlot.PlotPriceEngulfRect(tFindAllPatterns(i).nStartRec, tFindAllPatterns(i).nEndRec, sngMinY, sngMaxY, manLineColor(nDirection), manLineStyle(0), manLineWidth(0))
+                ' Colour, style and width all follow direction, as in PlotSpecificPattern.
+                oPlot.PlotPriceEngulfRect(tFindAllPatterns(i).nStartRec, tFindAllPatterns(i).nEndRec, sngMinY, sngMaxY, manLineColor(nDirection), manLineStyle(nDirection), manLineWidth(nDirection))
             Next i
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVE_EXCEPTION)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNATIVE_EXCEPTION, False)
