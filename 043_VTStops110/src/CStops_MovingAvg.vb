@@ -385,9 +385,9 @@ Public Class CStops_MovingAvg
                 lLastActive = -1
 
                 If mafParamValue(1) > 0 Then
-                    ' The first trade lasting longer than mafParamValue(1) bars stops plotting for
-                    ' it and every later trade. Trades already gathered are still drawn.
-                    If lExitRec > lEntryRec + mafParamValue(1) Then Exit Do
+                    ' A trade lasting longer than mafParamValue(1) bars is drawn only up to that
+                    ' many bars after entry, matching the tracking cap in CalculateExit.
+                    If lExitRec > lEntryRec + mafParamValue(1) Then lExitRec = lEntryRec + mafParamValue(1)
                 End If
 
                 ' Trades exiting within the average's period are skipped, since too little data
