@@ -715,12 +715,11 @@ Public Class CStops_2MovingAvg
 
                 If mafParamValue(2) > 0 AndAlso lEstExitRec > lEstEntryRec + mafParamValue(2) Then
 
-                    ' This is Exit While, not a skip: a trade longer than the bar limit ends
-                    ' plotting of it and of every later trade. Lines already gathered are still
-                    ' drawn below.
-                    Exit While
+                    ' A trade longer than the bar limit is drawn only up to that many bars after
+                    ' entry, matching the scan cap in CalculateExit.
+                    lEstExitRec = lEstEntryRec + CInt(mafParamValue(2))
 
-                Else
+                End If
 
                     ' Trades that end before both average periods have elapsed are not drawn.
                     If lEstExitRec > mafParamValue(1) And lEstExitRec > mafParamValue(0) Then
@@ -818,8 +817,6 @@ Public Class CStops_2MovingAvg
                         PlotPolyLine(lFirstActive, lEstExitRec, afValue, 0, afLineX, afLineY, anLinePoints, anLineType, nLineCount)
 
                     End If
-
-                End If
 
                 bInTrade = oSignals.GetNextTrade(lExitRec, lEstEntryRec, lEstExitRec, lExitRec, lEntryRec, fEntryValue, bLong)
 
