@@ -361,9 +361,8 @@ Public Class CStops_BreakEven
             Do While bIsTradeActive = True And nStartRec > 0
 
                 If mafParamValue(3) > 0 Then
-                    ' Exit Do stops the whole loop, so this trade and every later trade go
-                    ' undrawn.
-                    If nEndPlot > nStartRec + mafParamValue(3) Then Exit Do
+                    ' A longer trade is drawn only up to the time limit, as CalculateExit scans it.
+                    If nEndPlot > nStartRec + mafParamValue(3) Then nEndPlot = nStartRec + CInt(mafParamValue(3))
                 End If
                 Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
