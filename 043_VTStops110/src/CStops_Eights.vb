@@ -359,10 +359,10 @@ Public Class CStops_Eights
 
             Do While bTradeFound And (lEntry > 0)
                 bFlatAfter = False
-                ' The first trade lasting longer than parameter 2 bars ends plotting for it
-                ' and for every later trade.
+                ' A trade lasting longer than parameter 2 bars is drawn only up to that many
+                ' bars after entry, matching the scan limit in CalculateExit.
                 If (mafParamValue(2) > 0) AndAlso (lExit > lEntry + mafParamValue(2)) Then
-                    Exit Do
+                    lExit = lEntry + CInt(mafParamValue(2))
                 End If
 
                 Select Case mnEntryCalcOption
