@@ -318,11 +318,11 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             ' has no prior bar for the ATR.
             Do While bHasData And lEntryRec > 0
 
-                ' A trade lasting longer than parameter 2 bars ends the loop, so no later trade is
-                ' plotted.
+                ' A trade lasting longer than parameter 2 bars is drawn only up to that many bars
+                ' after entry, matching the scan cap in CalculateExitEx.
                 If mafParamValue(2) > 0 Then
                     If lEndRec > lEntryRec + mafParamValue(2) Then
-                        Exit Do
+                        lEndRec = lEntryRec + CInt(mafParamValue(2))
                     End If
                 End If
 
