@@ -326,12 +326,12 @@ Public Class CStops_FixedProfit
             End If
 
             bSignalFound = oSignals.GetNextTrade(0, nEntryBar, nExitBar, nNextExit, nNextEntry, fEntryValue, bLong)
-            ' Plotting ends at the first trade running more than parameter 2 bars past entry,
-            ' dropping every later trade, and at an entry bar of 0.
+            ' A trade running more than parameter 2 bars past entry is drawn only that far, as
+            ' CalculateExit scans it. Plotting ends at an entry bar of 0.
             While bSignalFound And nEntryBar > 0
                 If (mafParamValue(2) > 0) Then
                     If nExitBar > nEntryBar + mafParamValue(2) Then
-                        Exit While
+                        nExitBar = nEntryBar + CInt(mafParamValue(2))
                     End If
                 End If
                 Select Case mnEntryCalcOption
