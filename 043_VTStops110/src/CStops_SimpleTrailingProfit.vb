@@ -417,7 +417,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
 
                 If mafParamValue(2) > 0 Then
                     If lExitRec > (lEntryRec + mafParamValue(2)) Then
-                        Exit Do
+                        lExitRec = CInt(lEntryRec + mafParamValue(2))
                     End If
                 End If
 
