@@ -603,7 +603,7 @@ Public Class CStops_TrailingPivotPoint
          Do While (bTradeExists And lEntryBar > 0)
 
             If (mafParamValue(2) > 0) AndAlso (lExitBar > lEntryBar + mafParamValue(2)) Then
-               Exit Sub
+               lExitBar = lEntryBar + CInt(mafParamValue(2))
             End If
 
             Select Case mnEntryCalcOption
