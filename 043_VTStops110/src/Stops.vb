@@ -546,10 +546,10 @@ Public Class CStops_ProfitPivotPoint
 
       ' Trades entered on bar 0 end the loop, since the stop needs the bar before entry.
       Do While bGotTrade And nEntryBar > 0
-        ' A trade lasting more than parameter 2 bars ends the loop, so no later trade is drawn
-        ' either.
+        ' A trade lasting more than parameter 2 bars is drawn only up to that many bars after
+        ' entry, as CalculateExit scans it.
         If mafParamValue(2) > 0 Then
-          If nExitBar > nEntryBar + mafParamValue(2) Then Exit Do 'LAID-BACK STOP
+          If nExitBar > nEntryBar + mafParamValue(2) Then nExitBar = nEntryBar + CInt(mafParamValue(2)) 'LAID-BACK STOP
         End If
 
         'CONVERT ENTRY RELATIVE TO SELECTION - fEntry
