@@ -147,7 +147,7 @@ Public Class CStopsNSP_BreakEven
             While bNextTrade And (lEnterCandleRange > 0)
 
                 If mafParamValue(3) > 0 AndAlso lExitIndex > lEnterCandleRange + mafParamValue(3) Then
-                    Exit While
+                    lExitIndex = lEnterCandleRange + CInt(mafParamValue(3))
                 End If
 
                 ' OpenNextBar keeps the entry price supplied with the trade. The other options
