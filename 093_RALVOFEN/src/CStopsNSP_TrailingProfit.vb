@@ -361,8 +361,8 @@ Public Class CStopsNSP_TrailingProfit
         lTrailStartBar = 0
 
         If mafParamValue(3) > 0 Then
-          ' Exit Do ends the whole scan, so neither this trade nor any later one is plotted.
-          If lExitBar > lEntryBar + mafParamValue(3) Then Exit Do
+          ' A longer trade is plotted only up to the bar limit, as CalculateExit scans it.
+          If lExitBar > lEntryBar + mafParamValue(3) Then lExitBar = lEntryBar + CInt(mafParamValue(3))
         End If
 
         Select Case mnEntryCalcOption
