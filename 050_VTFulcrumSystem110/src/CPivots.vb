@@ -14,7 +14,7 @@ Public Class CPivots
 
         'initialize pivots
         Dim nPivot As Int32
-        For nPivot = 1 To PivotCount - 1
+        For nPivot = 0 To PivotCount - 1
             afHighPivot(nPivot) = afClose(nStart)
             afLowPivot(nPivot) = afClose(nStart)
             anLowBar(nPivot) = nStart
@@ -108,8 +108,8 @@ Public Class CPivots
 
     ''' <summary>
     ''' Returns the bar of the first pivot, newest first and high before low at each slot, lying
-    ''' strictly within fCushion of fLevel, and stores its price in fFoundPivot. Only slots 0 to
-    ''' nPivotCount - 2 are scanned. If nothing matches, it returns -1 and leaves fFoundPivot
+    ''' strictly within fCushion of fLevel, and stores its price in fFoundPivot. Slots 0 to
+    ''' nPivotCount - 1 are scanned. If nothing matches, it returns -1 and leaves fFoundPivot
     ''' unchanged.
     ''' </summary>
     Friend Shared Function nFindPivots(ByVal nRec As Int32, ByVal fLevel As Single, ByRef afLowPivot() As Single, ByRef afHighPivot() As Single, _
@@ -118,7 +118,7 @@ Public Class CPivots
 
         Dim nBar As Int32 = 0, bPivotFound As Boolean = False
         Dim nReturnBar As Int32 = -1
-        While nBar < nPivotCount - 1 And Not bPivotFound
+        While nBar < nPivotCount And Not bPivotFound
             If afHighPivot(nBar) < fLevel + fCushion And afHighPivot(nBar) > fLevel - fCushion Then
                 nReturnBar = anHighBar(nBar)
                 fFoundPivot = afHighPivot(nBar)
