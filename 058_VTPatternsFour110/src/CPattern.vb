@@ -146,9 +146,9 @@ Public Class CPivots
         Dim nCtr As Integer
         Dim bSuccess As Boolean
 
-        ' Older slots all point at nStart, so bCalculatePivots returns False until real pivots
+        ' All slots point at nStart, so bCalculatePivots returns False until real pivots
         ' have pushed these seeds out of the last two slots.
-        For nCtr = 1 To PivotCount - 1
+        For nCtr = 0 To PivotCount - 1
             afHighPivot(nCtr) = afClose(nStart)
             afLowPivot(nCtr) = afClose(nStart)
             anLowBar(nCtr) = nStart
