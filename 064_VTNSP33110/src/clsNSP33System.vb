@@ -208,7 +208,7 @@ End Class
 Class CPivots
 
     ''' <summary>
-    ''' Seeds pivot slots 1 to PivotCount-1 with the close at nStart, so early comparisons start
+    ''' Seeds pivot slots 0 to PivotCount-1 with the close at nStart, so early comparisons start
     ''' from equal values. Slot 0 and the developing pivot follow the direction set by nStart's high
     ''' against the prior high. No value is assigned to the result, so it returns False.
     ''' </summary>
@@ -219,8 +219,7 @@ Class CPivots
         Dim i As Integer
 
         'initialize pivots and barcounts to zero
-        'array zero is used as a temporary holding place, so it is ignored
-        For i = 1 To PivotCount - 1
+        For i = 0 To PivotCount - 1
             afHighPivot(i) = afClose(nStart)
             afLowPivot(i) = afClose(nStart)
             anLowBar(i) = nStart
