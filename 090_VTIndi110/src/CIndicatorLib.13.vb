@@ -722,9 +722,9 @@ Partial Public Class CIndicatorLib
             ' Locals
             Dim i As Integer
 
-            ' Slots 1 to PivotCount-1 of all four arrays are seeded with nStart and its close.
+            ' Slots 0 to PivotCount-1 of all four arrays are seeded with nStart and its close.
             ' indWTPivots reports False until real pivots have pushed these seeds out.
-            For i = 1 To PivotCount - 1
+            For i = 0 To PivotCount - 1
                 afHighPivot(i) = afClose(nStart)
                 afLowPivot(i) = afClose(nStart)
                 anLowBar(i) = nStart

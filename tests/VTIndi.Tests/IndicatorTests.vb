@@ -159,6 +159,25 @@ Public Class IndicatorTests
     End Sub
 
     <Fact>
+    Public Sub TheWTPivotHistoryStartsAtTheSeedCloseOnBothSides()
+        ' Bar 1's high rises, so a high is sought from it and every history slot holds bar 1 and
+        ' its close (10). The close of bar 3 (10) falls more than 1 ATR below that of bar 2 (12), so
+        ' the high of 13 at bar 2 is confirmed and the older high slots keep the seed, not 0.
+        Dim afHigh() As Single = {10, 11, 13, 12}, afLow() As Single = {8, 9, 11, 9}, afClose() As Single = {9, 10, 12, 10}
+        Dim afATR() As Single = {1, 1, 1, 1}
+        Dim anLowBar(3) As Integer, afLowPivot(3) As Single, anHighBar(3) As Integer, afHighPivot(3) As Single
+        Dim nPivotType As Integer, fNewPivot As Single, nNewPivotBar As Integer, bSignal As Boolean
+        Dim oLib As CIndicatorLibBase = Library()
+        Assert.True(oLib.indInitializeWTPivots(afHigh, afLow, afClose, nPivotType, fNewPivot, nNewPivotBar, anLowBar, afLowPivot, anHighBar, afHighPivot, bSignal, 3, 1))
+        For nRec As Integer = 2 To 3
+            oLib.indWTPivots(afHigh(nRec), afLow(nRec), afClose(nRec), afClose, nRec, nPivotType, fNewPivot, nNewPivotBar, anLowBar, afLowPivot, anHighBar, afHighPivot, 1, bSignal, afATR)
+        Next
+        Assert.True(bSignal)
+        Assert.Equal(New Single() {13, 10, 10, 10}, afHighPivot)
+        Assert.Equal(New Integer() {2, 1, 1, 1}, anHighBar)
+    End Sub
+
+    <Fact>
     Public Sub ARelativeIndicatorLinesTheReferenceSymbolUpByDate()
         ' The reference has no bar on 4 January, so it keeps 55 there. Relative strength in returns
         ' over 1 bar: (110 / 100) / (55 / 50), (121 / 110) / (55 / 55), (121 / 121) / (60.5 / 55).
