@@ -809,10 +809,10 @@ Public NotInheritable Class CCalc_WildersPivots
             Dim i As Integer
 
             'Initialize pivot arrays
-            For i = 1 To mnPivotCount - 1
+            For i = 0 To mnPivotCount - 1
                 ' Pivot history slots start at the close of the first calculated bar. This gives
                 ' the buffers a price level near the data until real pivots shift in. When
-                ' mnPivotCount is 0 or 1 the loop body does not run.
+                ' mnPivotCount is 0 the loop body does not run.
                 afHigh(i) = oDP.Close(lATR_Start)
                 afLow(i) = oDP.Close(lATR_Start)
                 anLowBar(i) = lATR_Start
