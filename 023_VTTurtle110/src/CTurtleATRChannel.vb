@@ -101,7 +101,7 @@ Public Class CTurtleATRChannel
 
         If Not oIndicators.indSimpleMovAvg(nStartRec, iFirst, oDP.ArrClose, nPeriods, afMean) Then Exit Sub
 
-        For nCount = System.Math.Max(nPeriods, nATRPeriods) + 1 To nEndRec
+        For nCount = nStartRec + System.Math.Max(nPeriods, nATRPeriods) + 1 To nEndRec
             ' With mean 50, volatility 1.5 and multipliers 2 and 1, the bands are 53 and 48.5.
             afUpper(nCount) = afMean(nCount) + (fUpper * afVolatility(nCount))
             afLower(nCount) = afMean(nCount) - (fLower * afVolatility(nCount))
