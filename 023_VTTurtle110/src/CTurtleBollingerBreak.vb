@@ -94,7 +94,7 @@ Public Class CTurtleBollingerBreak
 
         If Not oIndicators.indSimpleMovAvg(nStartRec, iFirst, oDP.ArrClose, nPeriods, afMean) Then Exit Sub
 
-        For nCount = nPeriods + 1 To nEndRec
+        For nCount = nStartRec + nPeriods + 1 To nEndRec
             ' The same multiplier applies on both sides. Mean 20, deviation 0.5 and multiplier 2
             ' give bands of 21 and 19.
             afUpper(nCount) = afMean(nCount) + (fBandWidth * afStd(nCount))
