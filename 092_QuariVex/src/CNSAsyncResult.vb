@@ -14,7 +14,7 @@ Public Class CNSAsyncResult
     Dim moCallback As AsyncCallback
     Dim mbCompleted As Boolean
     Dim mbCompletedSynchronous As Boolean
-    Dim moWaitHandle As AutoResetEvent
+    Dim moWaitHandle As ManualResetEvent
     Dim moException As Exception
     Dim moSyncLock As CNSLock
 
@@ -25,9 +25,7 @@ Public Class CNSAsyncResult
         moSyncLock = New CNSLock("", "NSAsyncResult", 10000)
         moSyncLock.AcquireWriterLock()
         Try
-            ' An AutoResetEvent releases a single WaitOne per Set and then resets, so later checks
-            ' should use IsCompleted.
-            moWaitHandle = New AutoResetEvent(False)
+            moWaitHandle = New ManualResetEvent(False)
             mbCompleted = False
         Finally
             moSyncLock.ReleaseWriterLock()
