@@ -322,6 +322,16 @@ Error_Handler:
 
     End Sub
 
+    ''' <summary>
+    ''' Left edge of the alert buttons, from the caption height of the last full redraw: centres the
+    ''' 17 px button in the space left of the scale strip. mfWidth 120 and a caption height of 100
+    ''' leave 56 px, so (56 - 17) / 2 + 1 = 20.5, stored as 20.
+    ''' </summary>
+    Private Function AlarmButtonXPos() As Integer
+        Dim nPos As Integer = mfWidth - (mfCapHeight / 2) - 14
+        Return ((nPos - 17) / 2) + 1
+    End Function
+
     Private Sub DrawClockControl(ByVal fX As Single, ByVal fY As Single)
         Dim fPercent As Single
         Dim bTemp As Boolean
@@ -399,10 +409,7 @@ Error_Handler:
             End With
 
             If mbAlertsVisible = True Then
-                nAlarmButtonXPos = mfWidth - (fPercent / 2) - 14
-                ' Centres the 17 px button in the space left of the scale strip. mfWidth 120 and
-                ' fPercent 100 leave 56 px, so (56 - 17) / 2 + 1 = 20.5, stored as 20.
-                nAlarmButtonXPos = ((nAlarmButtonXPos - 17) / 2) + 1
+                nAlarmButtonXPos = AlarmButtonXPos()
                 If mbMouseOver = True Then Call DrawSimpleButton(Not mbAlertsEnabled, fX + nAlarmButtonXPos - 1, fY + 3, 19, 19, &HFFA0A0A0)
                 Call DrawVolume(Not mbAlertsEnabled, fX + nAlarmButtonXPos, fY + 4)
 
@@ -600,8 +607,7 @@ Error_Handler:
                 SetDirty("IOTGraph_MouseUp")
             Else
 
-                nAlarmButtonXPos = mfWidth - (mfCapHeight / 2) - 14
-                nAlarmButtonXPos = ((nAlarmButtonXPos - 17) / 2) + 1
+                nAlarmButtonXPos = AlarmButtonXPos()
 
                 'Button  AlarmsEnabled
                 If fX >= (mfX + fOriX + nAlarmButtonXPos - 1) And fX <= (mfX + fOriX + nAlarmButtonXPos - 1 + 19) And fY >= (mfY + fOriY + 3) And fY <= (mfY + fOriY + 3 + 19) Then
