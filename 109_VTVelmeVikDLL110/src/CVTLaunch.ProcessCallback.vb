@@ -657,9 +657,9 @@ Partial Public Class CVTLaunch
         oInet.PostData(sServer, colParams)
     End Sub
 
-    ''' <summary>Another profile opens: the charts close, the world and the data server take the profile.</summary>
+    ''' <summary>Another profile opens: the charts close, the symbols queued for the last one are dropped, the world and the data server take the profile.</summary>
     Public Sub UpdateProfile(ByVal sProfilePath As String) Implements IOTProcessCallback.UpdateProfile
-        If Not moMain Is Nothing Then moMain.CloseAllCharts() : moMain.ReleaseAnalyses()
+        If Not moMain Is Nothing Then moMain.CloseAllCharts() : moMain.ReleaseAnalyses() : moMain.ClearSymbolQueue()
         OpenProfile(sProfilePath)
         LoadTimeframes()
         LoadAlerts()

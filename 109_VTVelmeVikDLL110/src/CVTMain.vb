@@ -642,14 +642,20 @@ Partial Public Class CVTMain
                 If (oCommand.nCommand And (enuSymbolCommand.enuSymbolAnalyze Or enuSymbolCommand.enuSymbolCalculateEasyColumns)) <> 0 Then
                     Dim oAnalysis As CAnalyze = modMain.goAnalyzeServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
                     If Not oAnalysis Is Nothing Then
-                        ' The stored bars of a symbol no chart shows are loaded first, as a chart loads them
-                        ' (the intraday ones too where the profile analyses an intraday timeframe).
-                        Dim bIntraday As Boolean = Enumerable.Range(0, goVote.NumPeriods).Any(Function(n) goVote.Period(n).Analyze AndAlso CPeriod.IsIntradayPeriodicity(goVote.Period(n).Periodicity))
-                        Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
-                        If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, bIntraday) : modMain.goDataServer.FreeReference(oData, Nothing)
-                        If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
-                        ' The focus list's setup column: the squares of the symbol's easy setup on its last bars.
-                        If (oCommand.nCommand And enuSymbolCommand.enuSymbolCalculateEasyColumns) <> 0 Then oAnalysis.RunEasySetupColumns(True) : FocusList.DataChanged(.sSymbol)
+                        Try
+                            ' The stored bars of a symbol no chart shows are loaded first, as a chart loads them
+                            ' (the intraday ones too where the profile analyses an intraday timeframe).
+                            Dim bIntraday As Boolean = Enumerable.Range(0, goVote.NumPeriods).Any(Function(n) goVote.Period(n).Analyze AndAlso CPeriod.IsIntradayPeriodicity(goVote.Period(n).Periodicity))
+                            Dim oData As CRTData = modMain.goDataServer.GetReference(.sSymbol, .sCountry, .sExchange, .nSymbolType, Nothing)
+                            If Not oData Is Nothing Then oData.RequestAllMissingData(False, 0, True, bIntraday) : modMain.goDataServer.FreeReference(oData, Nothing)
+                            If (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyze) <> 0 Then oAnalysis.RunAnalysis(False, (oCommand.nCommand And enuSymbolCommand.enuSymbolAnalyzeForceBT) <> 0, oCommand.nPass, False)
+                            ' The focus list's setup column: the squares of the symbol's easy setup on its last bars.
+                            If (oCommand.nCommand And enuSymbolCommand.enuSymbolCalculateEasyColumns) <> 0 Then oAnalysis.RunEasySetupColumns(True) : FocusList.DataChanged(.sSymbol)
+                        Catch
+                            ' A failed analysis (a symbol the open profile no longer holds) keeps no reference.
+                            modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+                            Throw
+                        End Try
                         If mcolAnalyses.ContainsKey(.sSymbol) Then modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing) Else mcolAnalyses(.sSymbol) = oAnalysis
                     End If
                 End If

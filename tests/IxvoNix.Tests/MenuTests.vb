@@ -14,10 +14,16 @@ Public Class MenuTests
     Public Sub FileNewMakesAndOpensAProfileAndOpenGoesBack()
         Program.Main()
         Dim sNew As String = Path.Combine(msDir, "PROFILES", "Second.vtp")
+        ' The open profile's symbols wait for their analysis: the new profile drops them (there
+        ' their analysis fails and stays pending, which keeps the throttle's AutoTrade waiting).
+        Converted().mnuFileOpenProfileClick("Default")
+        goOTProcessCallback.UpdateAllStrategyTables()
+        Assert.NotEqual(0, goOTProcessCallback.ProcessSymbolCmdCount())
 
         Converted().mnuFileNewClick(sNew)
 
         Assert.True(File.Exists(sNew), LoggedErrors())
+        Assert.Equal(0, goOTProcessCallback.ProcessSymbolCmdCount())
         Assert.Equal("Second", modUtilityMain.goProfile.Name)
         Converted().mnuFileOpenClick(Path.Combine(msDir, "PROFILES", "Default.vtp"))
         Assert.Equal("Default", modUtilityMain.goProfile.Name)

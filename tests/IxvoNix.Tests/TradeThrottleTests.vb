@@ -111,6 +111,26 @@ Public Class TradeThrottleTests
     End Sub
 
     ''' <summary>
+    ''' The analysis of a symbol the open profile doesn't hold (ACME on NYSE; the profile's is on
+    ''' NASDAQ) fails and keeps no reference: no analysis is left pending, which the throttle's
+    ''' AutoTrade would wait for.
+    ''' </summary>
+    <Fact>
+    Public Sub AFailedAnalysisKeepsNoReference()
+        Program.Main()
+        Converted().mnuFileOpenProfileClick("Default")
+        Dim sErrors As String = LoggedErrors()
+        Dim colAnalysis As SortedList(Of String, VTProcess110.CAnalyze) = CType(ChartMouseTests.Member(VTProcess110.modMain.goAnalyzeServer, "mcolAnalysis"), SortedList(Of String, VTProcess110.CAnalyze))
+        Dim fnReferences As Func(Of Integer) = Function() If(colAnalysis.ContainsKey("ACME;US;NYSE;Stock"), colAnalysis("ACME;US;NYSE;Stock").ReferenceCount, 0)
+        Dim nBefore As Integer = fnReferences()
+        goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuSymbolCommand.enuSymbolAnalyze,
+                                                         enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.None, enuNeuralNetworkPass.enuAnalyze)
+        goOTProcessCallback.ProcessCommands(False, True)
+        Assert.Contains("Field Strategies not found", LoggedErrors().Substring(sErrors.Length))
+        Assert.Equal(nBefore, fnReferences())
+    End Sub
+
+    ''' <summary>
     ''' Enable AutoTrade on a profile on the feed with Minutes 1 analysed, IBM's long and MSFT's short
     ''' signal, a trading window of a few seconds with Close Trades at End Time: the throttle's timer
     ''' places both trades at the window's start (the world's last 1-minute bar and its finished
