@@ -53,10 +53,9 @@ Public Class CGXTAccount
                 End If
                 'validate existence of numeric fields (Field Indexes: 8 - 19)
                 For nField = 8 To 19
-                    ' This TryParse overload uses the current thread culture. Whether "1.5" or
-                    ' "1,5" passes therefore depends on machine settings, while CreateMsg always
-                    ' writes numbers with goUSCulture.
-                    If Double.TryParse(sFields(nField), dVal) = False Then
+                    ' Numbers are read with goUSCulture, the same culture CreateMsg uses to
+                    ' write them, so the result does not depend on machine settings.
+                    If Double.TryParse(sFields(nField), NumberStyles.Float, goUSCulture, dVal) = False Then
                         sErrorMsg = "Field " & nField & " ('" & sFields(nField) & "') cannot be converted to a double."
                         Return False
                     End If
