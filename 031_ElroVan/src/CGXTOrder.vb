@@ -134,19 +134,19 @@ Public Class CGXTOrder
                 Return False
             End If
 
-            If sField(0).ToUpper <> "BUY" AndAlso sField(0).ToUpper <> "SL" Then
-                sErrorMsg = "Field 4 Qualifier / Order Type ('" & sField(0) & "') not MARKET, LIMITPRICE, STOPPRICE, STOPLIMIT."
+            If sField(4).ToUpper <> "MARKET" AndAlso sField(4).ToUpper <> "LIMITPRICE" AndAlso sField(4).ToUpper <> "STOPPRICE" AndAlso sField(4).ToUpper <> "STOPLIMIT" Then
+                sErrorMsg = "Field 4 Qualifier / Order Type ('" & sField(4) & "') not MARKET, LIMITPRICE, STOPPRICE, STOPLIMIT."
                 Return False
             End If
 
-            If Not Double.TryParse(sField(5), dPrice) Then
+            If Not Double.TryParse(sField(5), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dPrice) Then
                 sErrorMsg = "Field 5 BidOfferLImit ('" & sField(5) & "') cannot be converted to a double."
                 Return False
             End If
 
             ' Only convertibility is checked. The parsed quantity, prices and date are
             ' discarded, and no range or sign rule is applied.
-            If Not Double.TryParse(sField(3), dPrice) Then
+            If Not Double.TryParse(sField(3), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dPrice) Then
                 sErrorMsg = "Field 3 BidOfferPrice ('" & sField(3) & "') cannot be converted to a double."
                 Return False
             End If
