@@ -55,7 +55,7 @@ Public Class CGXTAccount
                 For nField = 8 To 19
                     ' Numbers are read with goUSCulture, the same culture CreateMsg uses to
                     ' write them, so the result does not depend on machine settings.
-                    If Double.TryParse(sFields(nField), NumberStyles.Float, goUSCulture, dVal) = False Then
+                    If Double.TryParse(sFields(nField), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dVal) = False Then
                         sErrorMsg = "Field " & nField & " ('" & sFields(nField) & "') cannot be converted to a double."
                         Return False
                     End If
@@ -74,7 +74,7 @@ Public Class CGXTAccount
 
                 'validate existence of numeric fields (Field Indexes: 8 - 19)
                 For nField = 8 To 19
-                    If Double.TryParse(sFields(nField), dVal) = False Then
+                    If Double.TryParse(sFields(nField), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dVal) = False Then
                         sErrorMsg = "Field " & nField & " ('" & sFields(nField) & "') cannot be converted to a double."
                         Return False
                     End If
@@ -93,7 +93,7 @@ Public Class CGXTAccount
                 For nField = 6 To 24
                     ' Field 22 is left out of the numeric check.
                     If nField <> 22 Then
-                        If Double.TryParse(sFields(nField), dVal) = False Then
+                        If Double.TryParse(sFields(nField), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dVal) = False Then
                             sErrorMsg = "Field " & nField & " ('" & sFields(nField) & "') cannot be converted to a double."
                             Return False
                         End If
@@ -123,7 +123,7 @@ Public Class CGXTAccount
                 'validate existence of numeric fields (Field Indexes: 3 - 17)
                 For nField = 3 To 17
                     If nField <> 22 Then
-                        If Double.TryParse(sFields(nField), dVal) = False Then
+                        If Double.TryParse(sFields(nField), NumberStyles.Float Or NumberStyles.AllowThousands, goUSCulture, dVal) = False Then
                             sErrorMsg = "Field " & nField & " ('" & sFields(nField) & "') cannot be converted to a double."
                             Return False
                         End If
@@ -378,7 +378,9 @@ Public Class CGXTAccount
                 'Create a new (closed) position
                 oClosedPosition = New CGXTPosition(oPosition.CreateMsg(True, True, True, False), CFixServer.enuCreationSource.enuFixMessage, oPosition.FuturesInfo)
                 oClosedPosition.ResetExecutionReports()
-                oClosedPosition.Orders.Clear()
+                For Each oOrder In oClosedPosition.Orders.Values
+                    oClosedPosition.RemoveOrder(oOrder)
+                Next
                 oClosedPosition.Quantity = 0
                 ' The index is colClosed.Count across all symbols, so numbering continues from one
                 ' symbol to the next. For example, Hist0 and Hist1 for the first symbol, then
@@ -396,7 +398,9 @@ Public Class CGXTAccount
                         colClosed.Add(oClosedPosition.HistoricalID, oClosedPosition)
                         oClosedPosition = New CGXTPosition(oPosition.CreateMsg(True, True, True, False), CFixServer.enuCreationSource.enuFixMessage, oPosition.FuturesInfo)
                         oClosedPosition.ResetExecutionReports()
-                        oClosedPosition.Orders.Clear()
+                        For Each oOrder In oClosedPosition.Orders.Values
+                            oClosedPosition.RemoveOrder(oOrder)
+                        Next
                         oClosedPosition.Quantity = 0
                         oClosedPosition.HistoricalID = oClosedPosition.Symbol & "-" & oClosedPosition.Account & "-Hist" & colClosed.Count
                     End If

@@ -116,26 +116,26 @@ Public Class CGXTPosition
                 '[11]  CostBasis.Quantity = (long)
                 '[13]  CostBasis.Amount = (double)
                 '[16]  MarketPrice = (double)
-                If Not Double.TryParse(sSplit(11), dVar) Then
+                If Not Double.TryParse(sSplit(11), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, goUSCulture, dVar) Then
                     sErrorMsg = "Field 11 Quantity ('" & sSplit(11) & "') cannot be converted to a double."
                     Return False
                 End If
-                If Not Double.TryParse(sSplit(13), dVar) Then
+                If Not Double.TryParse(sSplit(13), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, goUSCulture, dVar) Then
                     sErrorMsg = "Field 13 CostBasis ('" & sSplit(13) & "') cannot be converted to a double."
                     Return False
                 End If
-                If Not Double.TryParse(sSplit(16), dVar) Then
+                If Not Double.TryParse(sSplit(16), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, goUSCulture, dVar) Then
                     sErrorMsg = "Field 16 MarketPrice ('" & sSplit(16) & "') cannot be converted to a double."
                     Return False
                 End If
             Else
                 ' Other sources hold the last price in field 9 and the quantity in field 10.
-                ' TryParse here follows the current thread culture.
-                If Not Double.TryParse(sSplit(9), dVar) Then
+                ' TryParse here uses goUSCulture, matching how CreateMsg writes numbers.
+                If Not Double.TryParse(sSplit(9), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, goUSCulture, dVar) Then
                     sErrorMsg = "Field 9 LastPrice ('" & sSplit(9) & "') cannot be converted to a double."
                     Return False
                 End If
-                If Not Double.TryParse(sSplit(10), dVar) Then
+                If Not Double.TryParse(sSplit(10), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, goUSCulture, dVar) Then
                     sErrorMsg = "Field 10 Quantity ('" & sSplit(10) & "') cannot be converted to a double."
                     Return False
                 End If
@@ -1070,9 +1070,13 @@ Public Class CGXTPosition
             Dim sBuffer As String = String.Empty
             Try
 
-                ' Returns the internal list itself; reads and writes through it happen outside
-                ' moLockOrders.
-                Return mcolOrders
+                ' Returns a copy of the internal list taken under moLockOrders.
+                Me.moLockOrders.EnterReadLock()
+                Try
+                    Return New SortedList(Of String, CGXTOrder)(mcolOrders)
+                Finally
+                    Me.moLockOrders.ExitReadLock()
+                End Try
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBuffer)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sBuffer, False)
