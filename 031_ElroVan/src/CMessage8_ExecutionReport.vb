@@ -378,7 +378,7 @@ Partial Public Class CMessage8_ExecutionReport
                 ' For non-options this returns 0 without reading field 202. For options the field
                 ' has no default and must hold a number for CDbl.
                 If Me.SecurityType = "OPT" Then
-                    OptStrikePrice = CDbl(Me.GetField("202"))
+                    OptStrikePrice = Double.Parse(Me.GetField("202"), goUSCulture)
                 Else
                     OptStrikePrice = 0
                 End If
@@ -395,7 +395,7 @@ Partial Public Class CMessage8_ExecutionReport
             Try
                 ' Field 200 must be a year and month as yyyymm. Field 205 is the day, padded to
                 ' two digits. Example: "202403" and "5" give "20240305". The substrings then
-                ' reorder that to "03/05/2024" before CDate.
+                ' reorder that to "03/05/2024" before it is parsed as month/day/year.
                 If Me.SecurityType = "OPT" Then
                     Dim s As String
 
@@ -405,7 +405,7 @@ Partial Public Class CMessage8_ExecutionReport
 
                     s = s.Substring(4, 2) & "/" & s.Substring(6, 2) & "/" & s.Substring(0, 4)
 
-                    OptFutExpiration = CDate(s)
+                    OptFutExpiration = Date.ParseExact(s, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 Else
                     ' 1/1/1970 is the fixed "no expiration" value for non-options. GoodTillDate
                     ' uses the same value, so callers can test for it the same way.
@@ -546,12 +546,15 @@ Partial Public Class CMessage8_ExecutionReport
             Dim sNativeError As String = String.Empty
             Try
                 Dim sDate As String
+                Dim dGoodTillDate As Date
 
                 sDate = Me.GetField("432")
 
                 ' IsDate guards CDate, so an absent or unparseable field 432 gives 1/1/1970
                 ' instead of failing.
-                If IsDate(sDate) Then
+                If Date.TryParseExact(sDate, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dGoodTillDate) Then
+                    GoodTillDate = dGoodTillDate
+                ElseIf IsDate(sDate) Then
                     GoodTillDate = CDate(sDate)
                 Else
                     GoodTillDate = #1/1/1970#
@@ -568,7 +571,7 @@ Partial Public Class CMessage8_ExecutionReport
             Dim sNativeError As String = String.Empty
             Try
                 ' Absent field 44 reads as 0, as with market orders that carry no limit.
-                LimitPrice = CDbl(Me.GetField("44", "0"))
+                LimitPrice = Double.Parse(Me.GetField("44", "0"), goUSCulture)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
@@ -581,7 +584,7 @@ Partial Public Class CMessage8_ExecutionReport
             Dim sNativeError As String = String.Empty
             Try
                 ' Absent field 99 reads as 0.
-                StopPrice = CDbl(Me.GetField("99", "0"))
+                StopPrice = Double.Parse(Me.GetField("99", "0"), goUSCulture)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
@@ -650,7 +653,7 @@ Partial Public Class CMessage8_ExecutionReport
             Try
                 ' No default is given, so field 31 must be numeric. Unlike fields 32 and 44, an
                 ' absent value is not read as 0.
-                FillPrice = CDbl(Me.GetField("31"))
+                FillPrice = Double.Parse(Me.GetField("31"), goUSCulture)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
@@ -690,7 +693,7 @@ Partial Public Class CMessage8_ExecutionReport
             Try
                 ' Returned as Double, while QuantityFilled and QuantityRemaining are Integer. No
                 ' default, so field 14 must be numeric.
-                CumulativeQuantity = CDbl(Me.GetField("14"))
+                CumulativeQuantity = Double.Parse(Me.GetField("14"), goUSCulture)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try
@@ -702,7 +705,7 @@ Partial Public Class CMessage8_ExecutionReport
             Dim sNativeError As String = String.Empty
             Try
                 ' Field 6 has no default and must be numeric.
-                AvgPrice = CDbl(Me.GetField("6"))
+                AvgPrice = Double.Parse(Me.GetField("6"), goUSCulture)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, False)
             End Try

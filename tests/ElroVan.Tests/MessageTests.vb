@@ -42,4 +42,22 @@ Public Class MessageTests
         Assert.Contains("|59=0|60=20240105-14:30:00.000|76=SMART|", sSent)
         Assert.DoesNotContain("200=", sSent)
     End Sub
+
+    ''' <summary>
+    ''' An option fill is read on a machine whose culture writes dates day first and uses a decimal
+    ''' comma: the expiry (200 and 205) stays 5 March and the fill price stays 2.5.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOptionFillIsReadTheSameUnderAnyCulture()
+        Dim oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim oReport As CMessage8_ExecutionReport = CMessage.GetMsgObj("8", Received("35=8|34=7|49=SERVER|56=CLIENT|52=20240105-14:30:00|1=gx1001|11=T1|37=N5|39=2|150=2|55=IBM|167=OPT|200=202403|205=5|201=1|202=95|32=1|151=0|31=2.5|"), True, False)
+            Assert.Equal(#3/5/2024#, oReport.OptFutExpiration)
+            Assert.Contains("240305C", oReport.Symbol)
+            Assert.Equal(2.5, oReport.FillPrice)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        End Try
+    End Sub
 End Class
