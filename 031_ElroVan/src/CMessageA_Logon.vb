@@ -330,7 +330,7 @@ Public Class CMessageA_Logon
                         "9754=" & GeneratePasswordHash(sPassword, abPublicKey) & Chr(1) &
                         "9757=" & 4 &
                         ";" & sProduct.Replace(";", "") &
-                        ";" & sCapabilities &
+                        ";" & If(sCapabilities, "").Replace(";", "") &
                         ";" & sComputerName.Replace(";", "") &
                         ";" & nBuildVersion &
                         Chr(1), "") &
@@ -416,7 +416,7 @@ Public Class CMessageA_Logon
 
             Dim encrypted As Byte()
             If abPublicKey IsNot Nothing AndAlso abPublicKey.Length > 0 Then
-                Dim rsa As New RSACryptoServiceProvider
+                Using rsa As New RSACryptoServiceProvider
                 ' abPublicKey must be a CryptoAPI key blob. ImportCspBlob throws on any other
                 ' format.
                 rsa.ImportCspBlob(abPublicKey)
@@ -425,6 +425,7 @@ Public Class CMessageA_Logon
                 ' compare text. The output is as long as the key modulus, for example 128
                 ' bytes for a 1024-bit key, which is 172 Base64 characters after "RSA:".
                 encrypted = rsa.Encrypt(hash, True)
+                End Using
             Else
                 encrypted = hash
             End If
