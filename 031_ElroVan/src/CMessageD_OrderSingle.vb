@@ -452,8 +452,11 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
             Dim sNativeInfo As String = String.Empty
             Try
                 Dim sGoodTillDate As String = Me.GetField("432")
+                Dim dGoodTillDate As Date
 
-                If IsDate(sGoodTillDate) Then
+                If Date.TryParseExact(sGoodTillDate, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dGoodTillDate) Then
+                    Return dGoodTillDate
+                ElseIf IsDate(sGoodTillDate) Then
                     Return CDate(sGoodTillDate)
                 Else
                     ' An absent or unparseable 432 returns this fixed sentinel instead of failing.
@@ -474,7 +477,7 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
                 ' also stands for "no limit price".
                 Select Case Me.OrderType
                     Case "2", "4", "B"
-                        Return CDbl(Me.GetField("44"))
+                        Return Double.Parse(Me.GetField("44"), goUSCulture)
                     Case Else
                         Return 0
                 End Select
@@ -491,7 +494,7 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
                 ' Only types 3 and 4 carry 99. Other types return 0 without reading it.
                 Select Case Me.OrderType
                     Case "3", "4"
-                        Return CDbl(Me.GetField("99"))
+                        Return Double.Parse(Me.GetField("99"), goUSCulture)
                     Case Else
                         Return 0
                 End Select
@@ -557,9 +560,9 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
                 Try
                     If (Me.SecurityType(nLeg) = "OPT") Then
                         If (Me.IsMultiLeg()) Then
-                            dStrikePrice = CDbl(Me.GetField("612", nLeg, ""))
+                            dStrikePrice = Double.Parse(Me.GetField("612", nLeg, ""), goUSCulture)
                         Else
-                            dStrikePrice = CDbl(Me.GetField("202"))
+                            dStrikePrice = Double.Parse(Me.GetField("202"), goUSCulture)
                         End If
                     End If
                 Catch ex As Exception
@@ -612,11 +615,11 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
                         sExDate = Me.GetField("200") & Format(CInt(Me.GetField("205")), "00")
                     End If
                     Try
-                        ' Reorders yyyyMMdd into MM/dd/yyyy for CDate. A value shorter than 8
+                        ' Reorders yyyyMMdd into MM/dd/yyyy, parsed as month/day/year. A value shorter than 8
                         ' characters, or one that is not a date, throws here and is swallowed,
                         ' leaving the sentinel set above.
                         sExDate = sExDate.Substring(4, 2) & "/" & sExDate.Substring(6, 2) & "/" & sExDate.Substring(0, 4)
-                        dExpDate = CDate(sExDate)
+                        dExpDate = Date.ParseExact(sExDate, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                     Catch ex As Exception
                     End Try
                 End If
@@ -936,7 +939,7 @@ Partial Public Class CMessageD_OrderSingle : Inherits CMessage
                         sLegs &= "600=" & asSymbols(nLeg) & ChrW(1) & _
                                  "608=" & sSecType & ChrW(1) & _
                                  "609=" & asSecurityType(nLeg).ToUpper() & ChrW(1) & _
-                                 TIIf(asSecurityType(nLeg) = "OPT", "611=" & Format(adOptFutExpiration(nLeg), "yyyyMMdd") & ChrW(1) & _
+                                 If(asSecurityType(nLeg) = "OPT", "611=" & Format(adOptFutExpiration(nLeg), "yyyyMMdd") & ChrW(1) & _
                                                                  "612=" & adOptStrikePrice(nLeg).ToString(goUSCulture) & ChrW(1) & _
                                                                  "613=" & TIIf(abOptCall(nLeg), "1", "0") & ChrW(1), "") & _
                                  "623=" & anOrderQuantity(nLeg) & ChrW(1) & _
