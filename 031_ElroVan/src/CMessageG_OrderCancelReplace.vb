@@ -587,9 +587,12 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
             Try
                 Dim sGoodTillDate As String = GetField("432")
+                Dim dGoodTillDate As Date
                 ' A missing or unparseable tag 432 yields 1/1/1970 rather than an error. Callers
                 ' must treat that date as "no good-till date".
-                If IsDate(sGoodTillDate) Then
+                If Date.TryParseExact(sGoodTillDate, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dGoodTillDate) Then
+                    GoodTillDate = dGoodTillDate
+                ElseIf IsDate(sGoodTillDate) Then
                     GoodTillDate = CDate(sGoodTillDate)
                 Else
                     GoodTillDate = #1/1/1970#
@@ -612,7 +615,7 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
                 If sOrderType = "2" OrElse _
                    sOrderType = "4" OrElse _
                    sOrderType = "B" Then
-                    LimitPrice = CDbl(GetField("44"))
+                    LimitPrice = Double.Parse(GetField("44"), goUSCulture)
                 Else
                     LimitPrice = 0.0
                 End If
@@ -633,7 +636,7 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
                 ' it is 0.
                 If sOrderType = "3" OrElse _
                    sOrderType = "4" Then
-                    StopPrice = CDbl(GetField("99"))
+                    StopPrice = Double.Parse(GetField("99"), goUSCulture)
                 Else
                     StopPrice = 0.0
                 End If
@@ -704,9 +707,9 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
                 Try
                     If SecurityType(nLeg) = "OPT" Then
                         If Me.IsMultiLeg Then
-                            dOptStrikePrice = CDbl(GetField("612", nLeg, ""))
+                            dOptStrikePrice = Double.Parse(GetField("612", nLeg, ""), goUSCulture)
                         Else
-                            dOptStrikePrice = CDbl(GetField("202"))
+                            dOptStrikePrice = Double.Parse(GetField("202"), goUSCulture)
                         End If
                     End If
                 Catch e As Exception
@@ -763,12 +766,12 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
                     End If
 
                     Try
-                        ' This rearranges YYYYMMDD into MM/DD/YYYY, which CDate then parses with
-                        ' the current culture. A string shorter than 8 characters, or one that
+                        ' This rearranges YYYYMMDD into MM/DD/YYYY, which is then parsed as
+                        ' month/day/year. A string shorter than 8 characters, or one that
                         ' will not parse, is swallowed by the inner Catch and leaves the 1/1/1970
                         ' default.
                         sOptFutExpiration = sOptFutExpiration.Substring(4, 2) & "/" & sOptFutExpiration.Substring(6, 2) & "/" & sOptFutExpiration.Substring(0, 4)
-                        dOptFutExpiration = CDate(sOptFutExpiration)
+                        dOptFutExpiration = Date.ParseExact(sOptFutExpiration, "MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                     Catch e As Exception
                     End Try
                 End If
@@ -893,7 +896,7 @@ Partial Public Class CMessageG_OrderCancelReplace : Inherits CMessage
                                         sOrderRoute, _
                                         sExecInstructions, _
                                         bHidden, _
-                                        "", _
+                                        sOCAGroupID, _
                                         dUTCTransactionTime, _
                                         bGXisIB) & _
                    "41=" & sOrderIDToCancel & Chr(1)
