@@ -334,8 +334,12 @@ Public Class CTranscendClient
 
                 'Try and load the default account from the ini.
                 oIni = New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, VelnoMex.CDBUtils.INITableName)
-                Dim sDefaultAccount As String = oIni.LoadData(INI_SECTION, INI_ITEM_DEFAULT_ACCOUNT, "")
-                oIni.Dispose()
+                Dim sDefaultAccount As String
+                Try
+                    sDefaultAccount = oIni.LoadData(INI_SECTION, INI_ITEM_DEFAULT_ACCOUNT, "")
+                Finally
+                    oIni.Dispose()
+                End Try
                 ' A stored name that is not among the loaded accounts makes SetDefaultAccount
                 ' return False and leaves no default. Only an empty entry falls back to the first
                 ' account.
@@ -1750,8 +1754,11 @@ Public Class CTranscendClient
                     'Save the default account to the ini(if we're connected).
                     If mbLoggedIn Then
                         Dim oIni As New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, VelnoMex.CDBUtils.INITableName)
-                        oIni.SaveData(INI_SECTION, INI_ITEM_DEFAULT_ACCOUNT, oAccount.AccountName)
-                        oIni.Dispose()
+                        Try
+                            oIni.SaveData(INI_SECTION, INI_ITEM_DEFAULT_ACCOUNT, oAccount.AccountName)
+                        Finally
+                            oIni.Dispose()
+                        End Try
                     End If
 
                     'Notify other clients if needed

@@ -40,8 +40,11 @@ Public Class frmWELRITECLogin
             Dim oINI As New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, VelnoMex.CDBUtils.INITableName)
 
             'Position the form.
-            oINI.RestoreFormPosition(Me, Me.Location, Me.Size)
-            oINI.Dispose()
+            Try
+                oINI.RestoreFormPosition(Me, Me.Location, Me.Size)
+            Finally
+                oINI.Dispose()
+            End Try
 
             'set the parent window
             SetParentWindow(mnMainWindowHandle, Me.Handle.ToInt32)
@@ -64,8 +67,11 @@ Public Class frmWELRITECLogin
             Dim oINI As New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, VelnoMex.CDBUtils.INITableName)
 
             'Save the form location and size.
-            oINI.SaveFormPosition(Me)
-            oINI.Dispose()
+            Try
+                oINI.SaveFormPosition(Me)
+            Finally
+                oINI.Dispose()
+            End Try
             Exit Sub
 
         Catch ex As Exception When FilterNativeException(GetExceptionPointers, sNativeStackInfo)
