@@ -24,41 +24,41 @@ Public Class CIndKnowSureThingHistogram
    End Sub
 
    ''' <summary>
-   ''' Stops at the first parameter below 1, sets its message and returns False. The six line
-   ''' parameters can pass here with 1 or 2 and still produce no output, because PlotIndicator
+   ''' Stops at the first line parameter below 3 or histogram period below 1, sets its message and
+   ''' returns False. The six line parameters are checked against 3 because PlotIndicator
    ''' requires at least 3 for them.
    ''' </summary>
    Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
       Dim sErrorString As String = String.Empty
       Try
-         If mafParamValue(0) < 1 Then
+         If CInt(mafParamValue(0)) < 3 Then
             sErrorDescription = "KST ROC 1 must be greater than or equal " + _
-                "to one (1)."
+                "to three (3)."
             Exit Function
          End If
-         If mafParamValue(1) < 1 Then
+         If CInt(mafParamValue(1)) < 3 Then
             sErrorDescription = "KST ROC 2 must be greater than or equal " + _
-                "to one (1)."
+                "to three (3)."
             Exit Function
          End If
-         If mafParamValue(2) < 1 Then
+         If CInt(mafParamValue(2)) < 3 Then
             sErrorDescription = "KST ROC 3 must be greater than or equal " + _
-                "to one (1)."
+                "to three (3)."
             Exit Function
          End If
-         If mafParamValue(3) < 1 Then
+         If CInt(mafParamValue(3)) < 3 Then
             sErrorDescription = "KST ROC 4 must be greater than or equal " + _
-                "to one (1)."
+                "to three (3)."
             Exit Function
          End If
-         If mafParamValue(4) < 1 Then
+         If CInt(mafParamValue(4)) < 3 Then
             sErrorDescription = "KST SMA 1 must be greater than or equal to " + _
-                "one (1)."
+                "three (3)."
             Exit Function
          End If
-         If mafParamValue(5) < 1 Then
+         If CInt(mafParamValue(5)) < 3 Then
             sErrorDescription = "KST SMA 2 must be greater than or equal to " + _
-                "one (1)."
+                "three (3)."
             Exit Function
          End If
          ' Slots 6 and 7 are the two averaging periods of the histogram.
