@@ -230,8 +230,8 @@ Public Class CSystemVPTP
         'Plot if necessary
         If bPlot = True Then
             ' The scale covers the VPT and both bounds, so all three lines fit.
-            fLineBottoms = oIndicators.indMinArray(lMaxDataNeeded, lEndRec - lMaxDataNeeded, fVolPcTrend, fLowerBound)
-            fLineTops = oIndicators.indMaxArray(lMaxDataNeeded, lEndRec - lMaxDataNeeded, fVolPcTrend, fUpperBound)
+            fLineBottoms = oIndicators.indMinArray(lMaxDataNeeded, lEndRec - lMaxDataNeeded + 1, fVolPcTrend, fLowerBound)
+            fLineTops = oIndicators.indMaxArray(lMaxDataNeeded, lEndRec - lMaxDataNeeded + 1, fVolPcTrend, fUpperBound)
 
             ' VPT and bounds are drawn from lMaxDataNeeded, skipping records where the bounds are
             ' still 0.
