@@ -124,159 +124,161 @@ Public Class CAccount
 
             'Compare properties
             nValue = oAccount.AccountName.CompareTo(msAccountName)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.AccountNumber.CompareTo(msAccountNumber)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.AccountType.CompareTo(mnAccountType)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Bank.CompareTo(msBank)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Branch.CompareTo(msBranch)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             ' Both accounts must have a Commissions object, because its members are read directly.
             nValue = oAccount.Commissions.IncrementalCommissionEnabled.CompareTo(moCommissions.IncrementalCommissionEnabled)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.MaxCommissionEnabled.CompareTo(moCommissions.MaxCommissionEnabled)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.MinCommissionEnabled.CompareTo(moCommissions.MinCommissionEnabled)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionFunds.CompareTo(moCommissions.CommissionFunds)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionFutures.CompareTo(moCommissions.CommissionFutures)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
-            nValue = oAccount.Commissions.CommissionOptionsPerContract.CompareTo(moCommissions.CommissionOptionsPerContract) + _
-               oAccount.Commissions.CommissionOptionsPerTrade.CompareTo(moCommissions.CommissionOptionsPerTrade)
-            If nValue <> 0 Then Return nValue
+            nValue = oAccount.Commissions.CommissionOptionsPerContract.CompareTo(moCommissions.CommissionOptionsPerContract)
+            If nValue <> 0 Then Return -nValue
+
+            nValue = oAccount.Commissions.CommissionOptionsPerTrade.CompareTo(moCommissions.CommissionOptionsPerTrade)
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionStocks.CompareTo(moCommissions.CommissionStocks)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.IncrementalCommission.CompareTo(moCommissions.IncrementalCommission)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.MaxCommission.CompareTo(moCommissions.MaxCommission)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.MinCommission.CompareTo(moCommissions.MinCommission)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionReferenceFutures.CompareTo(moCommissions.CommissionReferenceFutures)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionReferenceStocks.CompareTo(moCommissions.CommissionReferenceStocks)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionTypeFunds.CompareTo(moCommissions.CommissionTypeFunds)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionTypeFutures.CompareTo(moCommissions.CommissionTypeFutures)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.CommissionTypeStocks.CompareTo(moCommissions.CommissionTypeStocks)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.IncrementalCommissionLimit.CompareTo(moCommissions.IncrementalCommissionLimit)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.IncrementalCommissionType.CompareTo(moCommissions.IncrementalCommissionType)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Commissions.MaxCommissionType.CompareTo(moCommissions.MaxCommissionType)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Credit.CompareTo(mdCredit)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.CurrentBP.CompareTo(mdCurrentBP)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.CurrentCash.CompareTo(mdCurrentCash)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.CurrentEquity.CompareTo(mdCurrentEquity)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.CurrentExcess.CompareTo(mdCurrentExcess)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.ExchangeRate.CompareTo(mdExchangeRate)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.CustomerInfo.CompareTo(msCustomerInfo)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.DefaultAccount.CompareTo(mbDefaultAccount)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.PermedForEquities.CompareTo(mbPermedForEquities)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.PermedForFutures.CompareTo(mbPermedForFutures)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.PermedForForex.CompareTo(mbPermedForForex)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.PermedForOptions.CompareTo(mbPermedForOptions)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Margin.CompareTo(mdMargin)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.MorningBP.CompareTo(mdMorningBP)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.MorningCash.CompareTo(mdMorningCash)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.MorningEquity.CompareTo(mdMorningEquity)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.MorningExcess.CompareTo(mdMorningExcess)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.MorningOvernightBP.CompareTo(mdMorningOvernightBP)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.QuantityToday.CompareTo(mfQuantityToday)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.RealizedPL.CompareTo(mdRealizedPL)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.UnrealizedPL.CompareTo(mdUnrealizedPL)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.OpeningBalance.CompareTo(mdOpeningBalance)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.LongPositionsValue.CompareTo(mdLongPositionsValue)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.ShortPositionsValue.CompareTo(mdShortPositionsValue)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.TaxType.CompareTo(mnTaxType)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.RequireNotificationConfirmation.CompareTo(mbRequireNotificationConfirmation)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.TradesToday.CompareTo(mnTradesToday)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
             nValue = oAccount.Loaded.CompareTo(mbLoaded)
-            If nValue <> 0 Then Return nValue
+            If nValue <> 0 Then Return -nValue
 
 
             'everything is the same
@@ -506,8 +508,7 @@ Public Class CAccount
         'Number of transactions 
         nCount = oReader.ReadInt32
 
-        ' With a count of zero or less, the existing transaction array is left as it is rather
-        ' than cleared.
+        ' With a count of zero or less, the transaction array is reset to an empty one.
         If nCount > 0 Then
             ReDim matTransactions(nCount - 1)
 
@@ -523,6 +524,8 @@ Public Class CAccount
 
                 matTransactions(lPntr) = oTransactions
             Next lPntr
+        Else
+            matTransactions = New IAccount.TypeAccountTransaction() {}
         End If
     End Sub
 
