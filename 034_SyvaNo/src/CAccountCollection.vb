@@ -118,7 +118,7 @@ Public Class CAccountCollection
 
 		Dim oAcoount As IAccount
 
-		moAccountsLock.EnterReadLock()
+		moAccountsLock.EnterWriteLock()
 		Try
 			' An unknown name returns False and leaves every flag unchanged; for a known name all
 			' flags are cleared first, so this call leaves exactly one account marked as default.
@@ -132,7 +132,7 @@ Public Class CAccountCollection
 				Return True
 			End If
 		Finally
-			moAccountsLock.ExitReadLock()
+			moAccountsLock.ExitWriteLock()
 		End Try
 
 	End Function
