@@ -118,6 +118,8 @@ Public Class CAccountDatabase
 
 				rs.MoveNext()
 			End While
+			rs.Close()
+			oQuery.Close()
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
@@ -142,12 +144,9 @@ Public Class CAccountDatabase
 			'dont add it if there is nothing to add
 			If (oAccount Is Nothing) Then Exit Sub
 
-			'first delete it if it is already in the db.
-			Remove(oAccount.AccountName)
-
-			' Remove runs first so that Add replaces an existing row instead of adding a second
-			' one with the same brokerage and name. After it, this select returns no rows and only
-			' serves as a cursor for AddNew.
+			' An account already stored under this brokerage and name is edited in place instead
+			' of being added a second time; its row is replaced only when Update succeeds, so a
+			' failure before that keeps the stored account.
 			Dim oQuery As QueryDef
 			oQuery = moBrokerageDB.CreateQueryDef("", "Parameters [parBrokerage] Text, [parAccountName] Text; " & _
 			 "Select * From Accounts Where [Brokerage] = [parBrokerage] AND [AccountName] = [parAccountName]")
@@ -167,8 +166,8 @@ Public Class CAccountDatabase
 			'Write the account object to the binarywriter
 			oAccount.ToBinary(oWriter)
 
-			'create a new empty record
-			rs.AddNew()
+			'create a new empty record, or edit the stored one
+			If rs.EOF Then rs.AddNew() Else rs.Edit()
 
 			' Brokerage must be set because Load and both delete queries filter on it; without it
 			' the row would never be found again.
@@ -182,6 +181,7 @@ Public Class CAccountDatabase
 
 			'Store the new Account
 			rs.Update()
+			rs.Close()
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
