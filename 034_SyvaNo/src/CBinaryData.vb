@@ -65,6 +65,7 @@ Public Class CBinaryData
     End Sub
 
     Public Sub New(ByRef abyData() As Byte, ByVal nStartIndex As Integer)
+        mnLength = LEN_HEADER
         FromBinary(abyData, nStartIndex)
     End Sub
 
@@ -117,7 +118,7 @@ Public Class CBinaryData
             Return Nothing
         End If
         pData = Marshal.AllocCoTaskMem(mnLength)
-
+        Try
         Marshal.WriteInt32(pData, nOffset, mnLength)
         nOffset += 4
         Marshal.WriteByte(pData, nOffset, mbyType)
@@ -141,8 +142,9 @@ Public Class CBinaryData
         WriteDataDoubleArray(mDataDateArray, pData, aby, nOffset) 'dates are passed and stored as OLE datetime values (double)
         WriteDataStringArray(mDataStringArray, pData, aby, nOffset)
         WriteDataByteArrayLong(mDataByteArrayLong, pData, aby, nOffset)
-
-        Marshal.FreeCoTaskMem(pData)
+        Finally
+            Marshal.FreeCoTaskMem(pData)
+        End Try
         Return aby
     End Function
 
@@ -190,6 +192,7 @@ Public Class CBinaryData
                 Return 0
             End If
 
+            Reset()
             mnLength = xLen
             nOffset += 4
             mbyType = Marshal.ReadByte(pData, nOffset)
@@ -224,6 +227,12 @@ Public Class CBinaryData
         If nSize < 0 OrElse nOffset < 0 OrElse nOffset > mnBufferLength - nSize Then
             Throw New IndexOutOfRangeException()
         End If
+    End Sub
+
+    Private Shared Sub CopyBlock(ByVal pDst As IntPtr, ByVal pSrc As IntPtr, ByVal nLength As Integer)
+        Dim aby(nLength - 1) As Byte
+        Marshal.Copy(pSrc, aby, 0, nLength)
+        Marshal.Copy(aby, 0, pDst, nLength)
     End Sub
 
 
@@ -782,11 +791,14 @@ Public Class CBinaryData
             CheckRange(nOffset, nLen * LEN_SHORT)
             ReDim anData(nLen - 1)
             pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_SHORT)
-            MoveMemory(pdata1.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_SHORT)
-            Marshal.Copy(pdata1, anData, 0, nLen)
+            Try
+                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_SHORT)
+                Marshal.Copy(pdata1, anData, 0, nLen)
+            Finally
+                Marshal.FreeCoTaskMem(pdata1)
+            End Try
             nOffset += nLen * LEN_SHORT
             oDataList.Add(nId, anData)
-            Marshal.FreeCoTaskMem(pdata1)
         Next nI1
         Return oDataList
     End Function
@@ -816,11 +828,14 @@ Public Class CBinaryData
             CheckRange(nOffset, nLen * LEN_INT)
             ReDim anData(nLen - 1)
             pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_INT)
-            MoveMemory(pdata1.ToInt32, pData.ToInt32 + nOffset, nLen * 4)
-            Marshal.Copy(pdata1, anData, 0, nLen)
+            Try
+                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * 4)
+                Marshal.Copy(pdata1, anData, 0, nLen)
+            Finally
+                Marshal.FreeCoTaskMem(pdata1)
+            End Try
             nOffset += nLen * LEN_INT
             oDataList.Add(nId, anData)
-            Marshal.FreeCoTaskMem(pdata1)
         Next nI1
         Return oDataList
     End Function
@@ -850,11 +865,14 @@ Public Class CBinaryData
             CheckRange(nOffset, nLen * LEN_SINGLE)
             ReDim afData(nLen - 1)
             pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_SINGLE)
-            MoveMemory(pdata1.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_SINGLE)
-            Marshal.Copy(pdata1, afData, 0, nLen)
+            Try
+                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_SINGLE)
+                Marshal.Copy(pdata1, afData, 0, nLen)
+            Finally
+                Marshal.FreeCoTaskMem(pdata1)
+            End Try
             nOffset += nLen * LEN_SINGLE
             oDataList.Add(nId, afData)
-            Marshal.FreeCoTaskMem(pdata1)
         Next nI1
         Return oDataList
     End Function
@@ -884,11 +902,14 @@ Public Class CBinaryData
             CheckRange(nOffset, nLen * LEN_DOUBLE)
             ReDim adData(nLen - 1)
             pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_DOUBLE)
-            MoveMemory(pdata1.ToInt32, pData.ToInt32 + nOffset, nLen * LEN_DOUBLE)
-            Marshal.Copy(pdata1, adData, 0, nLen)
+            Try
+                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_DOUBLE)
+                Marshal.Copy(pdata1, adData, 0, nLen)
+            Finally
+                Marshal.FreeCoTaskMem(pdata1)
+            End Try
             nOffset += nLen * LEN_DOUBLE
             oDataList.Add(nId, adData)
-            Marshal.FreeCoTaskMem(pdata1)
         Next nI1
         Return oDataList
     End Function
