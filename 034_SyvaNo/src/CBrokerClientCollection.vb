@@ -57,8 +57,11 @@ Public Class CBrokerClientCollection
 	End Sub
 
 	Private Sub ClearClients() Implements ZenveLor.IBrokerClientCollection.ClearClients
-        ' DictionaryBase.Clear goes through OnClear, not OnRemove, so the cleared clients are not
-        ' disposed here.
+        ' DictionaryBase.Clear goes through OnClear, not OnRemove, so the clients are disposed here
+        ' before the entries are cleared.
+        For Each oBroker As ZenveLor.IBrokerClient In Clients
+            If oBroker IsNot Nothing Then oBroker.Dispose()
+        Next
         Clear()
 	End Sub
 
