@@ -453,19 +453,34 @@ Public Class CConfirmationData
 
         Dim sOrderTable As String = OPEN_CONFIRMATIONS_TABLE
         Dim sSQL As String
+        Dim queDef As DAO.QueryDef
         Dim rsConfirm As DAO.Recordset
         Dim bsDataCache As System.IO.MemoryStream
         Dim bwData As System.IO.BinaryWriter
 
         'insert the order into the file
-        sSQL = "Select * From [" & sOrderTable & "] Where [Brokerage] = '" & SQLFixup(msBroker) _
-           & "' AND       [OrderNumber] = '" & SQLFixup(oOrder.OrderNumber) & "'"
+        sSQL = "Parameters [parBrokerage] Text, [parAccountName] Text, " _
+           & "           [parOrderNumber] Text, [parSymbol] Text, [parCountry] Text, " _
+           & "           [parExchange] Text, [parSymbolType] Int, " _
+           & "           [parDate] Date; " _
+           & "Select * From [" & sOrderTable _
+           & "] Where [Brokerage] = [parBrokerage] AND [AccountName] = [parAccountName] AND " _
+           & "      [OrderNumber] = [parOrderNumber] AND [Symbol] = [parSymbol] AND " _
+           & "      [Country] = [parCountry] AND [Exchange] = [parExchange] AND " _
+           & "      [SymbolType] = [parSymbolType] AND [Date] = [parDate]"
 
-        ' This lookup matches only Brokerage and OrderNumber, while RemoveOpen matched all eight
-        ' key fields. A stored row with the same order number but a different account, symbol,
-        ' country, exchange, symbol type or date therefore survives the delete, and the existing
-        ' row is kept while the new order is not written.
-        rsConfirm = moBrokerageDB.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
+        ' This lookup matches the same eight key fields, with the same values, as RemoveOpen, so
+        ' after the delete it is normally empty and the new order is written.
+        queDef = moBrokerageDB.CreateQueryDef("", sSQL)
+        queDef.Parameters("parBrokerage").Value = msBroker
+        queDef.Parameters("parAccountName").Value = oOrder.AccountName
+        queDef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
+        queDef.Parameters("parSymbol").Value = oOrder.Symbol
+        queDef.Parameters("parCountry").Value = oOrder.Country
+        queDef.Parameters("parExchange").Value = oOrder.Exchange
+        queDef.Parameters("parSymbolType").Value = oOrder.SymbolType
+        queDef.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+        rsConfirm = queDef.OpenRecordset(DAO.RecordsetTypeEnum.dbOpenDynaset)
 
         If rsConfirm.EOF = True Then
             bsDataCache = New System.IO.MemoryStream

@@ -405,6 +405,8 @@ namespace DAO
         {
             Parameter p = list.FirstOrDefault(x => string.Equals(x.Name, name, StringComparison.OrdinalIgnoreCase));
             if (p == null || !p.set) throw JetError.Make(3061, "Too few parameters. Expected " + list.Count + ".");
+            // Jet converts text given to a Date parameter, as the callers' US-format dates.
+            if (p.Value is string && p.Type == (short)DataTypeEnum.dbDate) return DateTime.Parse((string)p.Value, CultureInfo.InvariantCulture);
             return p.Value;
         }
 
