@@ -80,7 +80,7 @@ Public Class CCustomSort
             If sSort Is Nothing OrElse sSort.Length = 0 Then Exit Sub
 
             'isolate the column name and direction (asc/desc)
-            If InStr(sSort.ToUpper, "DESC", CompareMethod.Text) > 0 Then
+            If sSort.Trim.ToUpper.EndsWith(" DESC") Then
                 nSortType = SortDirEnum.Descending
                 ' The text compare also removes " DESC" and " desc", but only with a single space
                 ' before it; "[Symbol] DESC" becomes "[Symbol]" here and "Symbol" below.
@@ -130,7 +130,7 @@ Public Class CCustomSort
             If sSort Is Nothing OrElse sSort.Length = 0 Then Exit Sub
 
             'isolate the column name and direction (asc/desc)
-            If InStr(sSort.ToUpper, "DESC", CompareMethod.Text) > 0 Then
+            If sSort.Trim.ToUpper.EndsWith(" DESC") Then
                 nSortType = SortDirEnum.Descending
                 sColumnName = Replace(sSort, " Desc", "", 1, -1, CompareMethod.Text)
             Else
