@@ -65,7 +65,13 @@ Public Class CLogUtils
             If oDirInfo.Exists Then
                 For Each oFileInfo In oDirInfo.GetFiles
                     If oFileInfo.LastWriteTime < dtCutoff Then
-                        oFileInfo.Delete()
+                        Try
+                            oFileInfo.Delete()
+                        Catch exDelete As IOException
+                            ' A file that cannot be deleted now is tried again on the next Initialize.
+                        Catch exDelete As UnauthorizedAccessException
+                            ' A file that cannot be deleted now is tried again on the next Initialize.
+                        End Try
                     End If
                 Next
             End If
@@ -97,8 +103,8 @@ Public Class CLogUtils
             If moLoggingThread IsNot Nothing Then
                 If (moLoggingThread.ThreadState = System.Threading.ThreadState.Running) OrElse (moLoggingThread.ThreadState = System.Threading.ThreadState.WaitSleepJoin) Then
                     moExitThreadEvent.Set()
-                    ' Waits up to 5 seconds. The loop checks the exit event before draining,
-                    ' so lines still queued when it is set are not written.
+                    ' Waits up to 5 seconds. Once the exit event is set, the loop keeps
+                    ' draining until the queue is empty and then exits.
                     If Not moLoggingThread.Join(5000) Then
                         Log("CLogUtils_LoggingThread couldn't be terminated gracefully. Aborting it...")
                         moLoggingThread.Abort()
@@ -156,7 +162,7 @@ Public Class CLogUtils
     ''' <summary>
     ''' Writes at once to its own daily file, skipping the queue and the frequency filter. For
     ''' example, "Throttle" goes to MMddyy_Throttle.txt. AppendAllText does not create folders,
-    ''' so the archive folder must already exist; only ArchiveLog creates it.
+    ''' so the archive folder is created first if it is missing.
     ''' </summary>
     Public Shared Sub LogTradeThrottle(ByVal sMsg As String, ByVal bEmptyLineFirst As Boolean, ByVal sLogFileName As String)
         Dim sNativeStack As String = String.Empty
@@ -164,6 +170,7 @@ Public Class CLogUtils
             Dim sPathName As String
 
             sPathName = AppPath() & ARCHIVE_FOLDER & Format(Now, "MMddyy") & "_" & sLogFileName & ".txt"
+            Directory.CreateDirectory(AppPath() & ARCHIVE_FOLDER)
 
             File.AppendAllText(sPathName, TIIf(bEmptyLineFirst, vbNewLine, "") & Format(Now, "MMddyy HH:mm:ss") & ": " & sMsg & vbNewLine)
 
@@ -286,14 +293,18 @@ Public Class CLogUtils
     ''' </summary>
     Private Shared Sub LoggingThread()
         Dim oLogsToWrite As StringBuilder
+        Dim bExit As Boolean
 
         Do
             Try
-                If moExitThreadEvent.WaitOne(10, True) Then Exit Do
+                bExit = moExitThreadEvent.WaitOne(10, True)
                 moLogQueueLock.EnterWriteLock()
                 Try
                     ' Continue Do still runs the Finally, so the queue lock is released.
-                    If mqLogUpdates.Count = 0 Then Continue Do
+                    If mqLogUpdates.Count = 0 Then
+                        If bExit Then Exit Do
+                        Continue Do
+                    End If
                     Dim colTemp As Generic.Queue(Of String) = mqLogUpdates2
                     mqLogUpdates2 = mqLogUpdates
                     mqLogUpdates = colTemp
