@@ -74,7 +74,7 @@ Public Class CMultiLeg
                 nCompare = oLeg.OptionContract.CompareTo(moOption)
                 If nCompare <> 0 Then Return (nCompare)
             ElseIf oLeg.OptionContract IsNot Nothing AndAlso moOption Is Nothing Then
-                Return (-1)
+                Return (1)
             ElseIf oLeg.OptionContract Is Nothing AndAlso moOption IsNot Nothing Then
                 Return (-1)
             End If
@@ -120,7 +120,7 @@ Public Class CMultiLeg
         mfQuantity = oMultiLegSource.Quantity
 
         If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
-            If moOption Is Nothing Then
+            If moOption Is Nothing OrElse moOption Is oMultiLegSource.OptionContract Then
                 moOption = New COption
             End If
             moOption.CopyProperties(oMultiLegSource.OptionContract)
