@@ -49,7 +49,7 @@ Public Class CNotificationData
     Public Sub LoadNotifications(ByVal colNotifications As IOrderNotificationCollection, _
                                  ByVal bHistorical As Boolean)
         Dim oNotification As IOrderNotification
-        Dim oRS As dao.Recordset
+        Dim oRS As dao.Recordset = Nothing
         Dim sSQL As String
         Dim sProcName As String = String.Empty
 
@@ -98,6 +98,11 @@ Public Class CNotificationData
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Finally
+            If oRS IsNot Nothing Then
+                oRS.Close()
+                oRS = Nothing
+            End If
         End Try
     End Sub
 
@@ -109,6 +114,8 @@ Public Class CNotificationData
         Dim sProcName As String = String.Empty
 
         Try
+            If moBrokerageDB Is Nothing Then Return
+
             If bHistorical Then
                 InsertHistoricalNotification(oNotification)
             Else
@@ -128,6 +135,8 @@ Public Class CNotificationData
         Dim sProcName As String = String.Empty
 
         Try
+            If moBrokerageDB Is Nothing Then Return
+
             If bHistorical Then
                 UpdateHistoricalNotification(oNotification)
             Else
@@ -322,6 +331,7 @@ Public Class CNotificationData
 
         oRS = moBrokerageDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         ' If a row still matches the key at this point, the first match is deleted before the
         ' new row is added.
         If Not oRS.EOF Then oRS.Delete()
@@ -339,7 +349,9 @@ Public Class CNotificationData
         oRS.Fields("ProfitStopLevel").Value = oNotification.ProfitStopLevel
         oRS.Fields("Acknowledged").Value = oNotification.Acknowledged
         oRS.Update(1, False)
-        oRS.Close()
+        Finally
+            oRS.Close()
+        End Try
         oRS = Nothing
     End Sub
 
@@ -360,6 +372,7 @@ Public Class CNotificationData
 
         oRS = moBrokerageDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         ' If a row still matches the key at this point, the first match is deleted before the
         ' new row is added to the historical table.
         If Not oRS.EOF Then oRS.Delete()
@@ -377,7 +390,9 @@ Public Class CNotificationData
         oRS.Fields("ProfitStopLevel").Value = oNotification.ProfitStopLevel
         oRS.Fields("Acknowledged").Value = oNotification.Acknowledged
         oRS.Update(1, False)
-        oRS.Close()
+        Finally
+            oRS.Close()
+        End Try
         oRS = Nothing
     End Sub
 
@@ -396,6 +411,7 @@ Public Class CNotificationData
 
         oRS = moBrokerageDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         ' Only an existing row is changed. When no row matches the key, nothing is written and
         ' no row is created.
         If Not oRS.EOF Then
@@ -418,7 +434,9 @@ Public Class CNotificationData
             oRS.Update(1, False)
         End If
 
-        oRS.Close()
+        Finally
+            oRS.Close()
+        End Try
         oRS = Nothing
     End Sub
 
@@ -437,6 +455,7 @@ Public Class CNotificationData
 
         oRS = moBrokerageDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If Not oRS.EOF Then
             oRS.Edit()
             oRS.Fields("Brokerage").Value = msBroker
@@ -454,7 +473,9 @@ Public Class CNotificationData
             oRS.Update(1, False)
         End If
 
-        oRS.Close()
+        Finally
+            oRS.Close()
+        End Try
         oRS = Nothing
     End Sub
 
