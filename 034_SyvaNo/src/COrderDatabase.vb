@@ -67,9 +67,9 @@ Public Class COrderDatabase : Implements IDisposable
 
         Dim sCriteria As String
         Dim qdef As dao.QueryDef
-        Dim rs As dao.Recordset
+        Dim rs As dao.Recordset = Nothing
         Dim oOrder As IOrder
-        Dim reader As System.IO.BinaryReader
+        Dim reader As System.IO.BinaryReader = Nothing
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -106,6 +106,9 @@ Public Class COrderDatabase : Implements IDisposable
             rs = Nothing
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            If rs IsNot Nothing Then rs.Close()
         End Try
     End Sub
 
@@ -116,9 +119,9 @@ Public Class COrderDatabase : Implements IDisposable
 
         Dim sCriteria As String
         Dim qdef As dao.QueryDef
-        Dim rs As dao.Recordset
+        Dim rs As dao.Recordset = Nothing
         Dim oOrder As IOrder
-        Dim reader As System.IO.BinaryReader
+        Dim reader As System.IO.BinaryReader = Nothing
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -147,6 +150,9 @@ Public Class COrderDatabase : Implements IDisposable
             rs = Nothing
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            If rs IsNot Nothing Then rs.Close()
         End Try
     End Sub
 
@@ -361,7 +367,7 @@ Public Class COrderDatabase : Implements IDisposable
         Dim qdef As dao.QueryDef
         Dim rsDest As dao.Recordset
         Dim stream As System.IO.MemoryStream
-        Dim writer As System.IO.BinaryWriter
+        Dim writer As System.IO.BinaryWriter = Nothing
 
         ' Delete any existing row first. After that the select below normally finds nothing, and a
         ' fresh row is added.
@@ -377,6 +383,7 @@ Public Class COrderDatabase : Implements IDisposable
         qdef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
         rsDest = qdef.OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If rsDest.EOF = True Then
             stream = New System.IO.MemoryStream()
             writer = New System.IO.BinaryWriter(stream)
@@ -392,8 +399,11 @@ Public Class COrderDatabase : Implements IDisposable
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
             writer.Close()
         End If
-
-        rsDest.Close()
+        Finally
+            If writer IsNot Nothing Then writer.Close()
+            If rsDest.EditMode <> dao.EditModeEnum.dbEditNone Then rsDest.CancelUpdate()
+            rsDest.Close()
+        End Try
         rsDest = Nothing
     End Sub
 
@@ -402,7 +412,7 @@ Public Class COrderDatabase : Implements IDisposable
         Dim qdef As dao.QueryDef
         Dim rsDest As dao.Recordset
         Dim stream As System.IO.MemoryStream
-        Dim writer As System.IO.BinaryWriter
+        Dim writer As System.IO.BinaryWriter = Nothing
 
         ' Same delete-then-add as InsertOpen, but the row is added without checking EOF.
         RemoveHistoricalOrder(oOrder)
@@ -420,6 +430,7 @@ Public Class COrderDatabase : Implements IDisposable
         qdef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
         rsDest = qdef.OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         stream = New System.IO.MemoryStream()
         writer = New System.IO.BinaryWriter(stream)
         oOrder.ToBinary(writer)
@@ -431,7 +442,11 @@ Public Class COrderDatabase : Implements IDisposable
         VelnoMex.CDBUtils.AppendBinaryData(stream, rsDest.Fields("OrderData"))
         rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
         writer.Close()
-        rsDest.Close()
+        Finally
+            If writer IsNot Nothing Then writer.Close()
+            If rsDest.EditMode <> dao.EditModeEnum.dbEditNone Then rsDest.CancelUpdate()
+            rsDest.Close()
+        End Try
         rsDest = Nothing
     End Sub
 
@@ -440,7 +455,7 @@ Public Class COrderDatabase : Implements IDisposable
         Dim qdef As dao.QueryDef
         Dim rsDest As dao.Recordset
         Dim stream As System.IO.MemoryStream
-        Dim writer As System.IO.BinaryWriter
+        Dim writer As System.IO.BinaryWriter = Nothing
 
         sSQL = "Parameters [parBrokerage] Text, [parOrderNumber] Text; " & _
                "Select * From [" & OPEN_ORDERS_TABLE & "] Where " & _
@@ -452,6 +467,7 @@ Public Class COrderDatabase : Implements IDisposable
         qdef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
         rsDest = qdef.OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If rsDest.EOF = False Then
             stream = New System.IO.MemoryStream()
             writer = New System.IO.BinaryWriter(stream)
@@ -468,8 +484,11 @@ Public Class COrderDatabase : Implements IDisposable
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
             writer.Close()
         End If
-
-        rsDest.Close()
+        Finally
+            If writer IsNot Nothing Then writer.Close()
+            If rsDest.EditMode <> dao.EditModeEnum.dbEditNone Then rsDest.CancelUpdate()
+            rsDest.Close()
+        End Try
         rsDest = Nothing
     End Sub
 
@@ -481,7 +500,7 @@ Public Class COrderDatabase : Implements IDisposable
         Dim qdef As dao.QueryDef
         Dim rsDest As dao.Recordset
         Dim stream As System.IO.MemoryStream
-        Dim writer As System.IO.BinaryWriter
+        Dim writer As System.IO.BinaryWriter = Nothing
 
         sSQL = "Parameters [parBrokerage] Text, [parOrderNumber] Text; " & _
                "Select * From [" & HIST_ORDERS_TABLE & "] Where " & _
@@ -493,6 +512,7 @@ Public Class COrderDatabase : Implements IDisposable
         qdef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
         rsDest = qdef.OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If rsDest.EOF = False Then
             stream = New System.IO.MemoryStream()
             writer = New System.IO.BinaryWriter(stream)
@@ -505,8 +525,11 @@ Public Class COrderDatabase : Implements IDisposable
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
             writer.Close()
         End If
-
-        rsDest.Close()
+        Finally
+            If writer IsNot Nothing Then writer.Close()
+            If rsDest.EditMode <> dao.EditModeEnum.dbEditNone Then rsDest.CancelUpdate()
+            rsDest.Close()
+        End Try
         rsDest = Nothing
     End Sub
 

@@ -1036,6 +1036,8 @@ namespace DAO
             return row;
         }
 
+        public void CancelUpdate() { mode = EditModeEnum.dbEditNone; buf = null; }
+
         public void Delete()
         {
             Writable();
