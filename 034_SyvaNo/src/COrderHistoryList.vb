@@ -42,6 +42,7 @@ Public Class COrderHistoryList : Inherits MarshalByRefObject : Implements IOrder
         moOrdersLock.EnterWriteLock()
         Try
             mlistOrders.Add(oHistOrder)
+            AddOrder = mlistOrders.Count - 1
         Finally
             moOrdersLock.ExitWriteLock()
         End Try
@@ -81,6 +82,8 @@ Public Class COrderHistoryList : Inherits MarshalByRefObject : Implements IOrder
         Try
             If (mlistOrders.Count > 0) Then
                 IndexOfOrder = mlistOrders.IndexOf(oOrderHist)
+            Else
+                IndexOfOrder = -1
             End If
         Finally
             moOrdersLock.ExitReadLock()
