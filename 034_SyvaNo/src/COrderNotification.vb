@@ -43,8 +43,8 @@ Public Class COrderNotification
     ''' </remarks>
     Public Function CompareTo(ByVal oObject As Object) As Integer Implements System.IComparable.CompareTo
         Dim sMessage As String = String.Empty
-        ' If an exception is caught and logged, execution falls off the end and the function
-        ' returns 0, the same as an equal match.
+        ' If an exception is caught and logged, the function returns -1, the same as a
+        ' non-matching object.
         Try
             '   If object passed is not of the same type as this object
             If oObject Is Nothing Then
@@ -93,6 +93,7 @@ Public Class COrderNotification
             Return nResult
         Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMessage, False)
+            Return -1
         End Try
     End Function
 
@@ -105,7 +106,11 @@ Public Class COrderNotification
         End Get
 
         Set(ByVal sValue As String)
-            msAccountName = sValue
+            If sValue Is Nothing Then
+                msAccountName = ""
+            Else
+                msAccountName = sValue
+            End If
         End Set
     End Property
 
