@@ -130,6 +130,8 @@ Public Class COrderNotificationData
                                       ControlChars.NewLine & _
                                       "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & _
                                       sNativeStack), False)
+        Finally
+            If Not oRs Is Nothing Then oRs.Close()
         End Try
 
     End Sub
@@ -144,6 +146,8 @@ Public Class COrderNotificationData
         Dim sNativeStack As String = String.Empty
 
         Try
+            If moBrokerageDB Is Nothing Then Exit Sub
+
             If bHistorical Then
                 InsertHistoricalNotification(oNotification)
             Else
@@ -168,6 +172,8 @@ Public Class COrderNotificationData
         Dim sNativeStack As String = String.Empty
 
         Try
+            If moBrokerageDB Is Nothing Then Exit Sub
+
             If bHistorical Then
                 UpdateHistoricalNotification(oNotification)
             Else
@@ -457,6 +463,7 @@ Public Class COrderNotificationData
         oRs = moBrokerageDB.OpenRecordset(sSQL, _
                                           dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         ' Normally the earlier delete has already emptied this set. Any row still matching is
         ' deleted here, but only the first one.
         If Not oRs.EOF Then
@@ -489,7 +496,9 @@ Public Class COrderNotificationData
         oRs.Update(dao.UpdateCriteriaEnum.dbCriteriaKey, False)
 
         System.Diagnostics.Debug.Assert(True)
+        Finally
         oRs.Close()
+        End Try
         oRs = Nothing
 
     End Sub
@@ -516,6 +525,7 @@ Public Class COrderNotificationData
         oRs = moBrokerageDB.OpenRecordset(sSQL, _
                       dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If Not oRs.EOF Then
             oRs.Delete()
         End If
@@ -541,7 +551,9 @@ Public Class COrderNotificationData
         oRs.Update(dao.UpdateCriteriaEnum.dbCriteriaKey, False)
 
         System.Diagnostics.Debug.Assert(True)
+        Finally
         oRs.Close()
+        End Try
         oRs = Nothing
 
     End Sub
@@ -569,6 +581,7 @@ Public Class COrderNotificationData
         oRs = moBrokerageDB.OpenRecordset(sSQL, _
                       dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         ' When no row matches the key, nothing is written: Update never inserts. Use Insert for a
         ' notification that may not exist yet.
         If Not oRs.EOF Then
@@ -593,7 +606,9 @@ Public Class COrderNotificationData
         End If
 
         System.Diagnostics.Debug.Assert(True)
+        Finally
         oRs.Close()
+        End Try
         oRs = Nothing
 
     End Sub
@@ -617,6 +632,7 @@ Public Class COrderNotificationData
         oRs = moBrokerageDB.OpenRecordset(sSQL, _
                       dao.RecordsetTypeEnum.dbOpenDynaset)
 
+        Try
         If Not oRs.EOF Then
             oRs.Edit()
 
@@ -637,7 +653,9 @@ Public Class COrderNotificationData
         End If
 
         System.Diagnostics.Debug.Assert(True)
+        Finally
         oRs.Close()
+        End Try
         oRs = Nothing
 
     End Sub
