@@ -208,7 +208,7 @@ Public Class CPosition
             If Not oCompare.OptionContract Is Nothing AndAlso moOption Is Nothing Then
                 CompareTo = -1 : Exit Function
             ElseIf Not moOption Is Nothing AndAlso oCompare.OptionContract Is Nothing Then
-                CompareTo = -1 : Exit Function
+                CompareTo = 1 : Exit Function
             End If
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
@@ -508,8 +508,8 @@ Public Class CPosition
 
         Dim oTransaction As IPosition.TypePositionTransaction
 
-        ' The edited fill replaces the old entry outright; no field of the old entry is kept.
-        oTransaction = New IPosition.TypePositionTransaction
+        ' The edited fill starts from the old entry; fields not passed in here are kept.
+        oTransaction = matTransactions(nTransNumber)
         If sOrderNumber Is Nothing Then
             oTransaction.sOrderNumber = ""
         Else

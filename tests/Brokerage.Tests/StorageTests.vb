@@ -64,6 +64,26 @@ Public Class StorageTests
     End Sub
 
     <Fact>
+    Public Sub AnEditedMultiLegFillKeepsItsFeesAndIsStoredAsMultiLeg()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oManager As IPositionManager = MadePositions.Manager("Growth", "MSFT")
+        Dim oPosition As IPosition = MadePositions.AddStock(oManager, 100, 410.5)
+        oPosition.AddTransaction("O-2", #3/5/2025#, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderType.enuMarket, True, 50, 412, 0, 1.25, -20600)
+        ' The position window edits the price of the second fill.
+        oPosition.EditTransaction(1, "O-2", #3/5/2025#, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderType.enuMarket, 50, 411, 0, -20550)
+
+        Assert.Equal(1.25, oPosition.Transaction(1).dFees)
+        Call New CPositionDatabase("Paper", oDB).Insert(oManager, False)
+        Dim colPositions As IPositionCollection = New CPositionCollection
+        Call New CPositionDatabase("Paper", oDB).LoadOpenPositions(colPositions)
+
+        Assert.Equal("", ErrorLog())
+        Dim oRead As IPosition = colPositions.Position("Growth", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock).Positions(0)
+        Assert.Equal(411.0, oRead.Transaction(1).dPrice)
+        Assert.True(oRead.Transaction(1).bMultiLeg)
+    End Sub
+
+    <Fact>
     Public Sub OrderIsStoredAndReadBack()
         Dim oDB As DAO.Database = NewBrokerageDB()
         Dim oOrder As IOrder = New COrder
@@ -99,6 +119,48 @@ Public Class StorageTests
         Assert.Equal(#3/4/2025 10:15#, oRead.OrderDate)
         Assert.Equal("MSFT", oRead.MultiLegs(0).Symbol)
         Assert.Equal(0, oRead.CompareTo(oOrder))
+    End Sub
+
+    <Fact>
+    Public Sub OpenConfirmationWhoseNumberIsStoredForAnotherAccountIsStored()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oStore As New CConfirmationData("Paper", oDB)
+        Dim oGrowth As IOrder = New COrder
+        oGrowth.AccountName = "Growth"
+        oGrowth.OrderNumber = "C-5"
+        oGrowth.Symbol = "MSFT"
+        oGrowth.OrderDate = #3/4/2025 10:15#
+        Dim oIncome As IOrder = oGrowth.Clone
+        oIncome.AccountName = "Income"
+
+        oStore.Insert(oGrowth, False)
+        oStore.Insert(oIncome, False)
+        oStore.RemoveAllByAccount("Growth")
+        Dim colOpen As IOrderCollection = New COrderCollection
+        oStore.LoadOpenConfirmations(colOpen)
+
+        Assert.Equal("", ErrorLog())
+        Assert.Equal(1, colOpen.NumOrders)
+        Assert.Equal("Income", colOpen.Order("C-5").AccountName)
+    End Sub
+
+    <Fact>
+    Public Sub AnOpenConfirmationRemovedByItsOrderIsGone()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oStore As New CConfirmationData("Paper", oDB)
+        Dim oOrder As IOrder = New COrder
+        oOrder.AccountName = "Growth"
+        oOrder.OrderNumber = "C-6"
+        oOrder.Symbol = "MSFT"
+        oOrder.OrderDate = #3/4/2025 10:15#
+
+        oStore.Insert(oOrder, False)
+        oStore.Remove(oOrder, False)
+        Dim colOpen As IOrderCollection = New COrderCollection
+        oStore.LoadOpenConfirmations(colOpen)
+
+        Assert.Equal("", ErrorLog())
+        Assert.Equal(0, colOpen.NumOrders)
     End Sub
 
 End Class
