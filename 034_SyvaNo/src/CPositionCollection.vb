@@ -102,7 +102,7 @@ Public Class CPositionCollection
         'hit dictionary
         Try
             ' Matching ignores case (CompareMethod.Text).
-            oReturn = (From IPositionManager In Me.mcolPositions.Values Where StrComp(IPositionManager.ID, sID, CompareMethod.Text) = 0 Select IPositionManager)
+            oReturn = (From IPositionManager In Me.mcolPositions.Values Where StrComp(IPositionManager.ID, sID, CompareMethod.Text) = 0 Select IPositionManager).ToList
 
         Finally
             'release read lock
@@ -290,7 +290,7 @@ Public Class CPositionCollection
 
             'hit dictionary
             Try
-                oReturnList = (From IPositionManager In Me.mcolPositions.Values Where StrComp(IPositionManager.ID, sID, CompareMethod.Text) = 0 Select IPositionManager)
+                oReturnList = (From IPositionManager In Me.mcolPositions.Values Where StrComp(IPositionManager.ID, sID, CompareMethod.Text) = 0 Select IPositionManager).ToList
 
             Finally
                 'release read lock
