@@ -122,10 +122,12 @@ Public Class CPositionDatabase
             Do While Not dscrHistoricalPositions.EOF
                 bfr = CDBUtils.ReadBinaryData(dscrHistoricalPositions.Fields("PositionData"))
                 ' Historical positions are loaded without a grouping.
-                oPositionMgr = New CPositionManager
-                oPositionMgr.FromBinary(bfr)
-                colPositions.AddPosition(oPositionMgr)
-                bfr.Close()
+                If bfr IsNot Nothing Then
+                    oPositionMgr = New CPositionManager
+                    oPositionMgr.FromBinary(bfr)
+                    colPositions.AddPosition(oPositionMgr)
+                    bfr.Close()
+                End If
 
                 dscrHistoricalPositions.MoveNext()
             Loop
@@ -522,6 +524,8 @@ Public Class CPositionDatabase
                 ' than keeping an older value.
                 oPositionMgr.Grouping = ""
             End If
+            dscrOpenPositionsGrouping.Close()
+            oQueryDef.Close()
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
@@ -539,10 +543,12 @@ Public Class CPositionDatabase
         Try
             If oTradePlanManager.IsBasketTrade(sBroker, oPosition) Then
                 oPositionMgr.Grouping = "BASKET:" & oTradePlanManager.GetBasketID(sBroker, oPosition)
-                ' Adds a row without removing an earlier one for the same key.
+                ' Replaces any earlier row for the same key.
+                RemoveOpenPositionGrouping(oPositionMgr)
                 InsertOpenPositionGrouping(oPositionMgr)
             ElseIf oTradePlanManager.IsThrottleTrade(sBroker, oPosition) Then
                 oPositionMgr.Grouping = "THROTTLE:" & oTradePlanManager.GetThrottleID(sBroker, oPosition)
+                RemoveOpenPositionGrouping(oPositionMgr)
                 InsertOpenPositionGrouping(oPositionMgr)
             Else
                 oPositionMgr.Grouping = ""
