@@ -22,7 +22,7 @@ Public Class CPositionHistoryList
 
     Private Function IPositionHistoryList_AddPosition(ByVal oHistPosition As IPosition) As Integer Implements IPositionHistoryList.AddPosition
 
-        MyBase.Add(oHistPosition)
+        Return MyBase.Add(oHistPosition)
 
     End Function
 
