@@ -114,37 +114,37 @@ Public Class CPositionManager
 
 			oPositionMgr = DirectCast(oObject, IPositionManager)
 
-			nCompare = oPositionMgr.ID.CompareTo(msID)
+			nCompare = -oPositionMgr.ID.CompareTo(msID)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
 			End If
 
-			nCompare = oPositionMgr.AccountName.CompareTo(msAccountName)
+			nCompare = -oPositionMgr.AccountName.CompareTo(msAccountName)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
 			End If
 
-			nCompare = oPositionMgr.Country.CompareTo(msCountry)
+			nCompare = -oPositionMgr.Country.CompareTo(msCountry)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
 			End If
 
-			nCompare = oPositionMgr.Exchange.CompareTo(msExchange)
+			nCompare = -oPositionMgr.Exchange.CompareTo(msExchange)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
 			End If
 
-			nCompare = oPositionMgr.Symbol.CompareTo(msSymbol)
+			nCompare = -oPositionMgr.Symbol.CompareTo(msSymbol)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
 			End If
 
-			nCompare = oPositionMgr.SymbolType.CompareTo(mnSymbolType)
+			nCompare = -oPositionMgr.SymbolType.CompareTo(mnSymbolType)
 			If (nCompare <> 0) Then
 				CompareTo = nCompare
 				Exit Function
