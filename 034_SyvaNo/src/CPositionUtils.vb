@@ -6,10 +6,10 @@ Imports ZenveLor
 Public Class CPositionUtils
 
 	''' <summary>
-	''' This pairs each transaction with the next one and adds the P&amp;L of the earlier quantity,
-	''' from its price to the next price, to RealizedPL. With no transactions the method returns
-	''' early, and LastPrice is not updated. Only Future uses the futures formula, and every other
-	''' type uses the stock formula.
+	''' This pairs each transaction with the next one and sets RealizedPL to the sum of the P&amp;L
+	''' of each earlier quantity, from its price to the next price. With no transactions the method
+	''' returns early, and LastPrice is not updated. Only Future uses the futures formula, and every
+	''' other type uses the stock formula.
 	''' </summary>
 	Public Shared Sub UpdatePositionPL(ByVal oPosition As IPosition, ByVal dLastPrice As Double)
 		Dim nCtr As Integer
@@ -22,6 +22,7 @@ Public Class CPositionUtils
 				Exit Sub
 			End If
 
+			oPosition.RealizedPL = 0
 			For nCtr = 0 To oPosition.NumTransactions - 1
 				oEarliestTransaction = oPosition.Transactions(nCtr)
 
