@@ -22,7 +22,7 @@ Public Class CAppConfig
 		Try
 
 			' A section that exists but is built by a handler returning another type, such as a
-			' Hashtable, fails this cast. The exception path then runs instead of returning
+			' Hashtable, fails this cast. The exception path then logs it and returns
 			' sDefValue.
 			Dim nvData As NameValueCollection = CType(ConfigurationSettings.GetConfig(sSection), NameValueCollection)
 
@@ -43,9 +43,10 @@ Public Class CAppConfig
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sRtnValue)
 			' The Catch runs only when FilterNativeException returns True; otherwise the exception
-			' propagates. After logging, the function falls off the end and returns Nothing, not
+			' propagates. After logging, the function returns
 			' sDefValue.
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sRtnValue, False)
+			Return sDefValue
 		End Try
 
 	End Function
@@ -75,12 +76,13 @@ Public Class CAppConfig
 				Return nDefValue
 			Else
 				' VB conversion rules apply here: "2.5" gives 2, and "abc" or "" throws. A caught
-				' failure returns 0, not nDefValue.
+				' failure returns nDefValue.
 				Return CType(szRtn, Integer)
 			End If
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackInfo, False)
+			Return nDefValue
 		End Try
 
 	End Function
@@ -109,13 +111,14 @@ Public Class CAppConfig
 			If szRtn Is Nothing Then
 				Return fDefValue
 			Else
-				' Single.Parse uses the current culture, so a comma or a dot as decimal separator
-				' depends on the machine. A caught failure returns 0, not fDefValue.
-				Return Single.Parse(szRtn)
+				' Single.Parse uses the invariant culture, so the decimal separator is a dot
+				' on every machine. A caught failure returns fDefValue.
+				Return Single.Parse(szRtn, System.Globalization.CultureInfo.InvariantCulture)
 			End If
 
 		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackInfo, False)
+			Return fDefValue
 		End Try
 
 	End Function
@@ -145,13 +148,14 @@ Public Class CAppConfig
 				Return bDefValue
 			Else
 				' VB string-to-Boolean accepts "True" or "False" in any case, and numeric text,
-				' where any non-zero number is True. A caught failure returns False, not
+				' where any non-zero number is True. A caught failure returns
 				' bDefValue.
 				Return CType(szRtn, Boolean)
 			End If
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackInfo, False)
+			Return bDefValue
 		End Try
 
 	End Function
@@ -379,7 +383,7 @@ Public Class CAppConfig
 				End If
 
 				'//Add data to array
-				sBuf(nValue) = Single.Parse(szRtn)
+				sBuf(nValue) = Single.Parse(szRtn, System.Globalization.CultureInfo.InvariantCulture)
 
 				'//Next entry
 				nValue = nValue + 1
