@@ -198,6 +198,7 @@ Imports System.Runtime.InteropServices
       ' SortedList returns Object, and the implicit conversion to Single relies on Option Strict
       ' Off.
       fOldValue = mcolLeading(nHandle)
+      mcolLeading(nHandle) = fValue
       mfClockLeading -= fOldValue
       ' The old value leaves the same positive or negative sum it joined when added, because both
       ' places split on greater than zero.
@@ -252,6 +253,7 @@ Imports System.Runtime.InteropServices
 
     If mcolTrend.Contains(nHandle) Then
       fOldValue = mcolTrend(nHandle)
+      mcolTrend(nHandle) = fValue
       mfClockTrend -= fOldValue
     Else
       mcolTrend.Add(nHandle, fValue)
