@@ -72,9 +72,8 @@ Public Class CEventLog
         Console.WriteLine(sFormat, aoArg)
         Dim sMsg As String
         sMsg = String.Format(sFormat, aoArg)
-        ' Writes through the static API with msSource rather than through moLog, so Initialize
-        ' must have set the source first.
-        EventLog.WriteEntry(msSource, sMsg, EventLogEntryType.Information)
+        ' Writes through moLog, so Initialize must have set the source, log and machine first.
+        moLog.WriteEntry(sMsg, EventLogEntryType.Information)
       Catch e As Exception
         HandleLogException(e)
       End Try
@@ -91,7 +90,7 @@ Public Class CEventLog
         Console.WriteLine(sFormat, aoArg)
         Dim sMsg As String
         sMsg = String.Format(sFormat, aoArg)
-        EventLog.WriteEntry(msSource, sMsg, EventLogEntryType.Warning)
+        moLog.WriteEntry(sMsg, EventLogEntryType.Warning)
       Catch e As Exception
         HandleLogException(e)
       End Try
@@ -108,7 +107,7 @@ Public Class CEventLog
         Console.WriteLine(sFormat, aoArg)
         Dim sMsg As String
         sMsg = String.Format(sFormat, aoArg)
-        EventLog.WriteEntry(msSource, sMsg, EventLogEntryType.Error, nEventID)
+        moLog.WriteEntry(sMsg, EventLogEntryType.Error, nEventID, CShort(nCategory))
       Catch e As Exception
         HandleLogException(e)
       End Try
@@ -127,7 +126,7 @@ Public Class CEventLog
         sMsg = String.Format(sFormat, aoArg)
         ' CShort throws when the category falls outside the Int16 range. The inner Catch then
         ' drops the entry.
-        EventLog.WriteEntry(msSource, sMsg, EventLogEntryType.Error, nEventID, CShort(nCategory), abyRawData)
+        moLog.WriteEntry(sMsg, EventLogEntryType.Error, nEventID, CShort(nCategory), abyRawData)
       Catch e As Exception
         HandleLogException(e)
       End Try
@@ -145,7 +144,7 @@ Public Class CEventLog
         Console.WriteLine(sFormat, aoArg)
         Dim sMsg As String
         sMsg = String.Format(sFormat, aoArg)
-        EventLog.WriteEntry(msSource, sMsg, nType, nEventID, CShort(nCategory), abyRawData)
+        moLog.WriteEntry(sMsg, nType, nEventID, CShort(nCategory), abyRawData)
       Catch e As Exception
         HandleLogException(e)
       End Try
