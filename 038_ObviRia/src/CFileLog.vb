@@ -177,12 +177,12 @@ Imports System.Text
 			moLogLock.AcquireWriterLock()
 			Try
 				If Not moLogFile Is Nothing Then
-					moLogFile.Flush()
+					moLogFile.Close()
 					moLogFile = Nothing
 				End If
 
 				If Not moDatFile Is Nothing Then
-					moDatFile.Flush()
+					moDatFile.Close()
 					moDatFile = Nothing
 				End If
 			Catch ex As Exception
@@ -210,7 +210,7 @@ Imports System.Text
 			End If
 
 			' This uses the same category and event ID as LogWIN32Exception.
-			LogEntry(e.Source, sMessage, EventLogEntryType.Error, enuEventCategory.enuSystem, 17, Nothing)
+			LogEntry(e.Source, "{0}", EventLogEntryType.Error, enuEventCategory.enuSystem, 17, Nothing, sMessage)
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -221,7 +221,7 @@ Imports System.Text
 		Dim sNativeInfo As String = String.Empty
 		Try
 
-			LogEntry(e.Source, e.ToString, EventLogEntryType.Error, enuEventCategory.enuSystem, 17, Nothing)
+			LogEntry(e.Source, "{0}", EventLogEntryType.Error, enuEventCategory.enuSystem, 17, Nothing, e.ToString)
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -501,6 +501,9 @@ Imports System.Text
 			Exit Sub
 		End If
 
+		If Not moLogFile Is Nothing Then moLogFile.Close()
+		If Not moDatFile Is Nothing Then moDatFile.Close()
+
 		' In automatic mode this replaces the name from Initialize with the short date name.
 		msLogName = sLogName
 		If mbAutoFileName Then
@@ -612,7 +615,7 @@ Imports System.Text
 
 		Catch e As Exception
 			'!!! Write directly to the log file, no module trap
-			moLogFile.WriteLine("{0},{1},{2},{3},{4},{5},{6}", Now.ToString, "ParseErrorMessage", 17, 0, -1, e.ToString)
+			moLogFile.WriteLine("{0},{1},{2},{3},{4},{5},{6}", Now.ToString, "ParseErrorMessage", 17, 0, -1, e.ToString, -1)
 		End Try
 	End Sub
 
