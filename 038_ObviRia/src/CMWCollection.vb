@@ -18,7 +18,7 @@ Public Class CMWCollection
     ''' not insertion order, and they shift after each Add or Remove. 50 is only the starting
     ''' capacity.
     ''' </summary>
-    Private mcolObjects As New SortedList(50)
+    Private mcolObjects As New SortedList(CaseInsensitiveComparer.Default, 50)
     Private mnCompareMethod As Microsoft.VisualBasic.CompareMethod = vbTextCompare
 
 
@@ -209,8 +209,15 @@ Public Class CMWCollection
         Set(ByVal Value As Integer)
             ' Option Strict Off lets any Integer be stored in the enum field with no range check.
             mnCompareMethod = Value
+            mcolObjects = New SortedList(mcolObjects, KeyComparer())
         End Set
     End Property
+
+
+    Private Function KeyComparer() As IComparer
+        If mnCompareMethod = vbTextCompare Then Return CaseInsensitiveComparer.Default
+        Return Comparer.Default
+    End Function
 
 
     Private Sub DumpKeys()
