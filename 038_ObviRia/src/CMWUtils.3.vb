@@ -448,11 +448,11 @@ Partial Public Class CMWUtils
 
             If Len(sDate) >= 8 Then
 
-                nMonth = CShort(Mid$(sDate, 1, 2))
-                nDay = CShort(Mid$(sDate, 4, 2))
-                nYear = CShort(Mid$(sDate, 7, 4))
+                If IsNumeric(Mid$(sDate, 1, 2)) And IsNumeric(Mid$(sDate, 7, 4)) And IsNumeric(Mid$(sDate, 4, 2)) Then
+                    nMonth = CShort(Mid$(sDate, 1, 2))
+                    nDay = CShort(Mid$(sDate, 4, 2))
+                    nYear = CShort(Mid$(sDate, 7, 4))
 
-                If IsNumeric(nMonth) And IsNumeric(nYear) And IsNumeric(nDay) Then
                     ' DateSerial rolls an out-of-range month or day over, so month 13 becomes
                     ' January of the next year.
                     DateStringToUS = DateSerial(nYear, nMonth, nDay)
