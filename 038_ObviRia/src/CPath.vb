@@ -43,16 +43,17 @@ Public Class CPath
             ' The string is reversed so that InStr finds the last dot and the last separator
             ' first.
             sFull = StrReverse(Value)
-            i = InStr(1, sFull, ".", CompareMethod.Binary)
-            If i > 0 Then
-                ' Example: "C:\dir\file.txt" gives Extension ".txt", File "file" and Path
-                ' "C:\dir\". Without a dot, Extension stays empty.
-                msExtension = StrReverse(Left(sFull, i))
-                sFull = Right(sFull, Len(sFull) - i)
-            End If
             sFull = Replace(sFull, "/", "\")
             ' A colon counts as a separator, so "C:file" gives Path "C:" and File "file".
             sFull = Replace(sFull, ":", "\")
+            i = InStr(1, sFull, ".", CompareMethod.Binary)
+            If i > 0 AndAlso (InStr(1, sFull, "\", CompareMethod.Binary) = 0 OrElse _
+                    i < InStr(1, sFull, "\", CompareMethod.Binary)) Then
+                ' Example: "C:\dir\file.txt" gives Extension ".txt", File "file" and Path
+                ' "C:\dir\". Without a dot in the file name, Extension stays empty.
+                msExtension = StrReverse(Left(sFull, i))
+                sFull = Right(sFull, Len(sFull) - i)
+            End If
             i = InStr(1, sFull, "\", CompareMethod.Binary)
             If i > 0 Then
                 msFile = StrReverse(Left(sFull, i - 1))
