@@ -412,6 +412,7 @@ Public Sub RemoveCategory(ByVal sCategory As String)
                         If moCounters.ContainsKey(nKey) = True Then
                             Call moCounters.Remove(nKey)
                         End If
+                        pc.Dispose()
                     Next
                 Next
             Else
@@ -426,6 +427,7 @@ Public Sub RemoveCategory(ByVal sCategory As String)
                     If moCounters.ContainsKey(nKey) = True Then
                         Call moCounters.Remove(nKey)
                     End If
+                    pc.Dispose()
                 Next
             End If
             ' The category is deleted only after the matching moCounters entries are removed,
@@ -534,7 +536,7 @@ Public Sub StartAvgTimer32(ByVal sCounter As String, ByVal sCategory As String, 
                 .CounterObj.NextValue() 'seems to get started a little better if this is here
                 ' The start time is stored on the registered object, not in the counter, so a
                 ' later start on the same key replaces it.
-                .InitialValue = DateTime.Now.Ticks  'set the initial value - this will be subtracted
+                .InitialValue = Stopwatch.GetTimestamp()  'set the initial value - this will be subtracted
             Catch
                 'shouldn't get in here
             End Try
@@ -560,12 +562,12 @@ Public Sub StopAvgTimer32(ByVal sCounter As String, ByVal sCategory As String, B
         oCPerfCounter = CType(moCounters.Item(nKey), CPerfCounter)
         ' Adds the ticks elapsed since StartAvgTimer32 to the counter and one to its base, so the
         ' monitor shows the total time divided by the number of stops. Example: a stop 0.5 s after
-        ' its start adds 5,000,000 to the counter and 1 to the base. InitialValue is kept per key,
+        ' its start adds half of Stopwatch.Frequency to the counter and 1 to the base. InitialValue is kept per key,
         ' so nested timings need a different sInstance for each level, or the inner start
         ' overwrites the outer one.
         With oCPerfCounter
             'set the new current value to the difference between the initial value and now
-            .CounterObj.IncrementBy(DateTime.Now.Ticks - .InitialValue)
+            .CounterObj.IncrementBy(Stopwatch.GetTimestamp() - .InitialValue)
             'increment by one count to log that this call was monitored
             .CounterBaseObj.Increment()
             .CounterObj.NextValue()
