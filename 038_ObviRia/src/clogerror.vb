@@ -174,6 +174,7 @@ Public Class CLogError
 
         ' Open the connection
         SQLConn.Open()
+        Try
 
         ' Set the adapter to the command object
         da.SelectCommand = New SqlCommand(sSQLStatement, SQLConn)
@@ -221,8 +222,10 @@ Public Class CLogError
             bDBSave = True
         End If
 
-        ' Close the db
-        SQLConn.Close()
+        Finally
+            ' Close the db
+            SQLConn.Close()
+        End Try
 
         ' Update the display flag
         If nSuccess = 0 Then
@@ -251,6 +254,7 @@ Public Class CLogError
 
         ' Open the connection
         SQLConn.Open()
+        Try
 
         ' Get the current time
         dLogDate = Now
@@ -301,8 +305,10 @@ Public Class CLogError
             SQLCmd.ExecuteNonQuery()
         End If
 
-        ' Close the connection
-        SQLConn.Close()
+        Finally
+            ' Close the connection
+            SQLConn.Close()
+        End Try
 
     End Sub
 
@@ -327,10 +333,13 @@ Public Class CLogError
         ' Open the connection
         SQLCmd.Connection = SQLConn
         SQLConn.Open()
-        ' Insert the image
-        SQLCmd.ExecuteNonQuery()
-        ' Close the db
-        SQLConn.Close()
+        Try
+            ' Insert the image
+            SQLCmd.ExecuteNonQuery()
+        Finally
+            ' Close the db
+            SQLConn.Close()
+        End Try
 
     End Sub
     
