@@ -59,7 +59,9 @@ Partial Public Class CPaperClient
             oPos = New CPosition
             Call oPos.CopyProperties(oPosition)
             If mcolOpenPositions.ContainsPosition(oPosition.ManagerID) Then
-                Call RemoveOpenPositionEx(oPosition, True)
+                ' The position and its value leave the open collection and the account; the copy
+                ' below comes back as the closed or the grown position.
+                Call RemoveOpenPosition(oPosition, True)
                 ' Subtracts the transactions counted as open earlier, not including the fill just
                 ' added. For example, 3 transactions after this fill reduce the count by 2.
                 nOpenPositions = nOpenPositions - (oPosition.Transactions.Length - 1)
@@ -83,15 +85,15 @@ Partial Public Class CPaperClient
                     For Each tTrans In oPos.Transactions
                         oPos.RealizedPL = oPos.RealizedPL + tTrans.dAmount
                     Next
-                    ' In both outcomes the copy is re-added only when its ManagerID is already in
-                    ' the history collection. Otherwise neither counter grows.
-                    If mcolHistPositions.ContainsPosition(oPos.ManagerID) Then
+                    ' In both outcomes the copy is re-added only when its ManagerID is not already
+                    ' in the history collection. Otherwise neither counter grows.
+                    If mcolHistPositions.ContainsPosition(oPos.ManagerID) = False Then
                         AddPosition(oPos, True, True)
                         nHistPositions = nHistPositions + 1
                     End If
                 Else
                     oPos.AggregateQuantity = oPos.AggregateQuantity + tTransaction.fQuantity
-                    If mcolHistPositions.ContainsPosition(oPos.ManagerID) Then
+                    If mcolHistPositions.ContainsPosition(oPos.ManagerID) = False Then
                         AddPosition(oPos, True, False)
                         nOpenPositions = nOpenPositions + oPos.Transactions.Length
                     End If
@@ -143,7 +145,7 @@ ProcError:
         Dim sNextField As String
 
         If nDelimiter = 0 Then
-            sNextField = sLine.Substring(1)
+            sNextField = ""
         ElseIf nDelimiter <> -1 Then
             sNextField = sLine.Substring(0, nDelimiter)
         Else
@@ -151,6 +153,7 @@ ProcError:
         End If
 
         If sNextField.Length = 0 Then
+            sLine = sLine.Remove(0, nDelimiter + 1)
             GetNextField = sNextField
             Exit Function
         End If

@@ -101,7 +101,6 @@ Partial Public Class CPaperClient
         Dim nFees As Integer = FindColumn(colHeader, "FEES", "FEE")
         Dim nFolio As Integer = FindColumn(colHeader, "FOLIO NAME")
         Dim nAccountNum As Integer = FindColumn(colHeader, "ACCOUNT NAME", "ACCOUNT NUMBER")
-        Dim colPositions As New Dictionary(Of String, IPosition)(StringComparer.OrdinalIgnoreCase)
         Dim sLine As String
         Dim colRow As List(Of String)
         Dim tTransaction As IPosition.TypePositionTransaction
@@ -139,8 +138,13 @@ Partial Public Class CPaperClient
                 Continue Do
             End If
 
-            bExists = colPositions.TryGetValue(sSymbol, oPosition) AndAlso (oPosition.NumTransactions > 0 OrElse oPosition.AggregateQuantity <> 0)
-            If Not bExists Then
+            ' A fill of a symbol the account holds goes to its open position, which LoadTransaction
+            ' replaces with the grown or the closed copy; any other fill opens a new position.
+            Dim oManager As IPositionManager = mcolOpenPositions.Position(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
+            bExists = oManager IsNot Nothing AndAlso oManager.ContainsPosition(sSymbol, nSymbolType)
+            If bExists Then
+                oPosition = oManager.Position(sSymbol, nSymbolType)
+            Else
                 oPosition = New CPosition
                 oPosition.AccountName = sAccountName
                 oPosition.Symbol = sSymbol
@@ -153,7 +157,6 @@ Partial Public Class CPaperClient
                 oPosition.UnderlyerSymbolType = nSymbolType
                 oPosition.Margin = dMargin
                 oPosition.PriceFactor = dPriceFactor
-                colPositions(sSymbol) = oPosition
             End If
             LoadTransaction(sSymbol, sCountry, sExchange, nSymbolType, oPosition, tTransaction, bExists,
                             -tTransaction.dPrice * tTransaction.fQuantity - tTransaction.dCommission - tTransaction.dFees, nOpenPositions, nHistPositions)

@@ -1328,7 +1328,7 @@ Imports System.Globalization
 
         'Find the text until the next delimiter
         If nDelimiter = 0 Then
-            sValue = sLine.Substring(1)
+            sValue = ""
         ElseIf nDelimiter = -1 Then
             sValue = sLine
         Else
@@ -1336,7 +1336,10 @@ Imports System.Globalization
         End If
 
         'See if there is an empty value
-        If sValue.Length = 0 Then Return sValue
+        If sValue.Length = 0 Then
+            sLine = sLine.Remove(0, nDelimiter + 1)
+            Return sValue
+        End If
 
         ' With a tab separator the value keeps its surrounding spaces. With any other separator,
         ' spaces and tabs are trimmed at both ends.
