@@ -448,9 +448,8 @@ Partial Public Class CPaperClient
 			dMargin = oAccount.Margin
 			bDefaultAccount = oAccount.DefaultAccount
 
-			' This overload keeps the last account, so resetting the only account fails and
-			' returns False.
-			If DeleteAccount(sAccountName, sError) Then
+			' The last account may be deleted here because it is reopened straight away.
+			If DeleteAccount(sAccountName, False, sError) Then
 				' A reset always reopens the account with 50,000 cash, dated at the current
 				' time.
 				Return AddAccount(sAccountNumber, sAccountName, 50000.0, oCommissions, dMargin, bDefaultAccount, goGlobals.OT_Now(), sError)
@@ -533,7 +532,9 @@ Partial Public Class CPaperClient
 					moConfirmationData.RemoveAllByAccount(sAccountName)
 					moPositionData.RemoveAllByAccount(sAccountName)
 					'remove the plans associated with the account.
-					moTradePlanManager.RemovePlansByAccount(sAccountName)
+					If Not moTradePlanManager Is Nothing Then
+						moTradePlanManager.RemovePlansByAccount(sAccountName)
+					End If
 
 					colPositions = mcolOpenPositions.PositionsByAccount(sAccountName)
 					For Each oPositionManager In colPositions
