@@ -107,6 +107,10 @@ Partial Public Class CPaperClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuOrderReplacePlaced, oOrder)
                 Return ProcessOrder(oOrder, oDP, nLastRec, dOrderDate)
             End If
+            oOrder.TimeInForce = oOrder.OrderBeingReplaced.TimeInForce
+            oOrder.OrderType = oOrder.OrderBeingReplaced.OrderType
+            oOrder.LimitPrice = oOrder.OrderBeingReplaced.LimitPrice
+            oOrder.StopPrice = oOrder.OrderBeingReplaced.StopPrice
             Return False
         End If
         ' Reached only when the number is not among the open orders.
@@ -160,10 +164,13 @@ Partial Public Class CPaperClient
     ''' </summary>
     Private Sub ImportPortfolio(ByVal sDBPath As String) Implements IBrokerClient.ImportPortfolio
         Dim oDB As dao.Database = goDBEngine().OpenDatabase(sDBPath)
-        ImportAccountsPortfolio(oDB)
-        ImportOpenPositionsPortfolio(oDB)
-        ImportHistPositionsPortfolio(oDB)
-        oDB.Close()
+        Try
+            ImportAccountsPortfolio(oDB)
+            ImportOpenPositionsPortfolio(oDB)
+            ImportHistPositionsPortfolio(oDB)
+        Finally
+            oDB.Close()
+        End Try
     End Sub
 
     Private Function SupportedMode(ByVal nMode As enuMode) As Boolean Implements IBrokerClient.SupportedMode
@@ -396,9 +403,8 @@ Partial Public Class CPaperClient
                 nPos = 0
                 dInvested = 0
                 bToday = (dDate = dToday)
-                ' On the last day the date carries the current time. The OT_Now check below
-                ' depends on this to value positions with their own periodicity's data instead of
-                ' daily bars.
+                ' On the last day the date carries the current time. The last-day check below
+                ' values positions with their own periodicity's data instead of daily bars.
                 If bToday Then
                     dDate = goGlobals.OT_Now()
                 End If
@@ -416,7 +422,7 @@ Partial Public Class CPaperClient
                         ' Options are valued only outside backtest, simulation and optimize modes.
                         ' In those modes they add neither open profit nor invested amount.
                         If oPosition.SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse (goGlobals.Mode <> enuMode.LAB_MODE AndAlso goGlobals.Mode <> enuMode.SIMULATION_MODE AndAlso goGlobals.Mode <> enuMode.HOT_STRATEGY_FINDER_MODE) Then
-                            If dDate = goGlobals.OT_Now() Then
+                            If bToday Then
                                 oDP = moDataManager.GetDP(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, oPosition.Periodicity, oPosition.Compression)
                             Else
                                 oDP = moDataManager.GetDP(oPosition.Symbol, oPosition.Country, oPosition.Exchange, oPosition.SymbolType, enuPeriodicity.enuPeriodDaily, 1)
@@ -472,7 +478,7 @@ Partial Public Class CPaperClient
                 ' relative to that peak.
                 dMaxDrawdown = Math.Max(dMaxDrawdown, dPeak - adEquity(nDay))
                 If adEquity(nDay) <> 0 Then
-                    dMaxDrawdownPct = Math.Max(dMaxDrawdownPct, (dPeak - adEquity(nDay)) / dPeak)
+                    If dPeak <> 0 Then dMaxDrawdownPct = Math.Max(dMaxDrawdownPct, (dPeak - adEquity(nDay)) / dPeak)
                     If dInvested <> 0 Then
                         ' Each day adds its invested share divided by the number of days, so the
                         ' total is the average over the curve. Example: 5000 invested of 10000
