@@ -41,7 +41,7 @@ Partial Public Class CPaperClient
                 If (oOrder.Periodicity = nPeriodicity And oOrder.Compression = nCompression) Then
                     oDP = moDataManager.GetDP(oOrder.Symbol, oOrder.Country, oOrder.Exchange, oOrder.SymbolType, nPeriodicity, nCompression)
                     If oDP Is Nothing OrElse oDP.NumRec <= 0 Then
-                        Exit Sub
+                        Continue For
                     End If
                     ' nEndRec is the last bar of the series and is used as the fill record.
                     moDataManager.GetLastBarInfo(oDP, True, nEndRec, dBarDate, dFillPrice)

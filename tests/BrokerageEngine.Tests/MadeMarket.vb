@@ -112,6 +112,11 @@ Friend Class CMadeDataManager
         mcolSeries(oDP.Symbol) = oDP
     End Sub
 
+    ''' <summary>The symbol's series is no longer to be had (GetDP answers Nothing).</summary>
+    Friend Sub Remove(ByVal sSymbol As String)
+        mcolSeries.Remove(sSymbol)
+    End Sub
+
     Friend Function Series(ByVal sSymbol As String) As CMadeDP
         Dim oDP As CMadeDP = Nothing
         mcolSeries.TryGetValue(sSymbol, oDP)

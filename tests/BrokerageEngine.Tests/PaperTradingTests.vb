@@ -54,4 +54,63 @@ Public Class PaperTradingTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    ''' <summary>A market buy of 100 before the open, as the order window places it.</summary>
+    Private Shared Sub PlaceBuy(ByVal oClient As IBrokerClient, ByVal sSymbol As String)
+        Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = sSymbol, .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuBuy, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 100, .sAccountName = "Practice"}
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(oDetails, sToken, Nothing), sToken)
+    End Sub
+
+    ''' <summary>
+    ''' The pass at a bar's close fills IBM's order although the order placed before it, for AAA,
+    ''' finds no data at that moment.
+    ''' </summary>
+    <Fact>
+    Public Sub ABarClosePassFillsTheNextOrderWhenAnEarlierOrdersSymbolHasNoData()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("AAA", 20, 21, 22)
+        Dim oIBM As CMadeDP = oMarket.AddStock("IBM", 100, 101, 102)
+        Dim oClient As IBrokerClient = ConnectedPaperBroker(oDB, oMarket)
+        OpenAccount(oClient, "Practice")
+        PlaceBuy(oClient, "AAA")
+        PlaceBuy(oClient, "IBM")
+        Assert.Equal(2, oClient.OpenOrderCollection.NumOrders)
+
+        oMarket.DataManager.Remove("AAA")
+        oIBM.AddBar(oMarket.Opening.AddMinutes(1), oIBM.NumRec, 105, 105, 105, 105, 100, 0, True)
+        oClient.ProcessEntirePortfolio(enuPeriodicity.enuPeriodDaily, 1)
+
+        Assert.Equal(1, oClient.OpenOrderCollection.NumOrders)
+        Dim oPosition As IPositionManager = oClient.OpenPositionCollection.Position("Practice", "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+        Assert.NotNull(oPosition)
+        Assert.Equal(105.0, oPosition.Positions(0).EntryPrice)
+    End Sub
+
+    ''' <summary>Resetting the only account reopens it with 50,000 and nothing held.</summary>
+    <Fact>
+    Public Sub ResettingTheOnlyAccountReopensIt()
+        Dim oDB As DAO.Database = NewBrokerageDB()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("IBM", 100, 101, 102)
+        Dim oClient As IBrokerClient = ConnectedPaperBroker(oDB, oMarket)
+        OpenAccount(oClient, "Practice")
+        Dim sError As String = ""
+        For Each oAccount As IAccount In oClient.AccountCollection.Accounts
+            If oAccount.AccountName <> "Practice" Then Assert.True(oClient.DeleteAccount(oAccount.AccountName, sError), sError)
+        Next
+        Assert.Equal(1, oClient.AccountCollection.NumAccounts)
+        PlaceBuy(oClient, "IBM")
+        oMarket.DataManager.Tick("IBM", 105, oMarket.Opening.AddMinutes(1))
+        Assert.Equal(50000.0 - 100 * 105.0, oClient.AccountCollection.Account("Practice").CurrentCash, 6)
+
+        Assert.True(oClient.ResetAccount("Practice", sError), sError)
+
+        Assert.Equal(1, oClient.AccountCollection.NumAccounts)
+        Assert.Equal(50000.0, oClient.AccountCollection.Account("Practice").CurrentCash, 6)
+        Assert.False(oClient.OpenPositionCollection.ContainsPosition("Practice", "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+    End Sub
+
 End Class
