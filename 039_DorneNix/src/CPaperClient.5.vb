@@ -569,6 +569,8 @@ Partial Public Class CPaperClient
             End If
         End If
 
+        bSucceed = True
+
         For nIndex = 0 To adClosePrice.Length - 1
             'begin the execution procedure.
             oOriginalOrder.Symbol = asSymbols(nIndex)
@@ -578,8 +580,6 @@ Partial Public Class CPaperClient
 
             If Not aoContracts(nIndex) Is Nothing Then _
                 oOriginalOrder.OptionContract = aoContracts(nIndex).Contract
-
-            bSucceed = True
 
             ' Buy and SellShort open positions; Sell and BuyToCover go through exit
             ' processing.
