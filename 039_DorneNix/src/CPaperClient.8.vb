@@ -19,8 +19,9 @@ Partial Public Class CPaperClient
         Dim sNativeErrorInfo As String
 
         sNativeErrorInfo = String.Empty
+        Dim oFrm As frmNewPosition = Nothing
         Try
-            Dim oFrm As New frmNewPosition
+            oFrm = New frmNewPosition
             Dim nPosition As Integer
             Dim nResult As DialogResult
             Dim oAccount As IAccount
@@ -81,9 +82,12 @@ Partial Public Class CPaperClient
                     UpdateAccount(oAccount, True)
                 End If
             End If
+            oFrm.Dispose()
             oFrm = Nothing
         Catch oErr As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
             LogError(oErr, Err.Number, Err.Description, oErr.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True) 'V2.1.8
+        Finally
+            If Not oFrm Is Nothing Then oFrm.Dispose()
         End Try
     End Sub
 
@@ -122,6 +126,11 @@ Partial Public Class CPaperClient
                     'Get Default Execution Date
                     If moOTUtility.SimMode Then
                         oDP = moDataManager.GetDP(oPosMgr.Symbol, oPosMgr.Country, oPosMgr.Exchange, oPosMgr.SymbolType, oPosition.Periodicity, oPosition.Compression)
+                        If oDP Is Nothing Then
+                            sMsg = TL("No data could be loaded for symbol '%1'.", oPosition.Symbol)
+                            moNSManager.ShowError(sMsg) '2.0.46
+                            Exit Sub
+                        End If
                         moDataManager.GetLastBarInfo(oDP, True, nBar, dBarDate, dData)
                         oPeriod = oDP.TradePeriod(oPosition.Periodicity, oPosition.Compression)
                         dTimeNow = oPeriod.SessionClose(dBarDate, oPeriod.SessionNumber(dBarDate))
