@@ -145,7 +145,7 @@ Public Class CSystemCouldBounce
             Exit Sub
         End If
 
-        If oIndicators.indLowestLow(0, oDP.NumRec, fHH, CInt(Me.ParameterValue(5)), fHHx) = False Then
+        If oIndicators.indHighestHigh(0, oDP.NumRec, fHH, CInt(Me.ParameterValue(5)), fHHx) = False Then
             Exit Sub
         End If
 
@@ -168,10 +168,10 @@ Public Class CSystemCouldBounce
                     Continue For
                 End If
             ElseIf fSSA(i) < fSSB(i) Then       ' SSA below SSB
-                If fHHx(i) > 0 AndAlso fClose(i - 1) >= fSSB(i - 1) - fATR AndAlso fClose(i) < fSSBLL(i) Then
+                If fHHx(i) > 0 AndAlso fClose(i - 1) >= fSSA(i - 1) - fATR AndAlso fClose(i) < fSSBLL(i) Then
                     'Downtrend
                     Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
-                ElseIf fHigh(i - 1) < fSSB(i - 1) - fATR AndAlso fHigh(i) >= fSSBLL(i) AndAlso fClose(i) < fSSBLL(i) Then
+                ElseIf fHigh(i - 1) < fSSA(i - 1) - fATR AndAlso fHigh(i) >= fSSBLL(i) AndAlso fClose(i) < fSSBLL(i) Then
                     'Pullback
                     Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
                 Else
