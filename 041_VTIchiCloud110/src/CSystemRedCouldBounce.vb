@@ -145,7 +145,7 @@ Public Class CSystemRedCouldBounce
             Exit Sub
         End If
 
-        If oIndicators.indLowestLow(0, oDP.NumRec, fKijunHH, CInt(Me.ParameterValue(5)), fKijunHHx) = False Then
+        If oIndicators.indHighestHigh(0, oDP.NumRec, fKijunHH, CInt(Me.ParameterValue(5)), fKijunHHx) = False Then
             Exit Sub
         End If
 
@@ -158,7 +158,7 @@ Public Class CSystemRedCouldBounce
             If fSSA(i) < fSSB(i) Then       ' SSA below SSB
                 ' Trend buy also needs the prior close at or below SSB plus the band and this
                 ' close above the upper band. Buy marks sit at SSB, sell marks at SSA.
-                If fKijunHHx(i) > 0 AndAlso fClose(i - 1) <= fSSB(i - 1) + fATR AndAlso fClose(i) > fSSAHH(i) Then
+                If fKijunLLx(i) > 0 AndAlso fClose(i - 1) <= fSSB(i - 1) + fATR AndAlso fClose(i) > fSSAHH(i) Then
                     'Uptrend
                     Call oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, fSSB(i), enuPCDChartZone.enuChartZonePricePlot)
                 ElseIf fLow(i - 1) > fSSB(i - 1) + fATR AndAlso fLow(i) <= fSSAHH(i) AndAlso fClose(i) > fSSAHH(i) Then
@@ -168,12 +168,12 @@ Public Class CSystemRedCouldBounce
                     Continue For
                 End If
             ElseIf fSSA(i) > fSSB(i) Then   ' SSB below SSA
-                ' Trend sell compares the prior close with SSA less the band, while this close is
-                ' tested against the band below SSB.
-                If fKijunHHx(i) > 0 AndAlso fClose(i - 1) >= fSSA(i - 1) - fATR AndAlso fClose(i) < fSSBLL(i) Then
+                ' Trend sell mirrors the buy: the prior close at or above SSB less the band and this
+                ' close below the lower band.
+                If fKijunHHx(i) > 0 AndAlso fClose(i - 1) >= fSSB(i - 1) - fATR AndAlso fClose(i) < fSSBLL(i) Then
                     'Downtrend
                     Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
-                ElseIf fHigh(i - 1) < fSSA(i - 1) - fATR AndAlso fHigh(i) >= fSSBLL(i) AndAlso fClose(i) < fSSBLL(i) Then
+                ElseIf fHigh(i - 1) < fSSB(i - 1) - fATR AndAlso fHigh(i) >= fSSBLL(i) AndAlso fClose(i) < fSSBLL(i) Then
                     'Pullback
                     Call oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, fSSA(i), enuPCDChartZone.enuChartZonePricePlot)
                 Else
