@@ -148,14 +148,18 @@ Public Class CStops_SimplePositionTrailingProfit
 
             'Crank through the trades in bar-order...
             bMoreTrades = oSignals.GetNextTrade(0, lEntryRec1, lExitRec1, lNextEntryRec, lNextExitRec, fEntryValue, bLong, tTrade)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bMoreTrades And lEntryRec1 = 0 Then bMoreTrades = oSignals.GetNextTrade(lNextEntryRec, lEntryRec1, lExitRec1, lNextEntryRec, lNextExitRec, fEntryValue, bLong, tTrade)
 
-            ' An entry at record 0 ends the walk, because the stop reads the bar before entry.
             Do While (bMoreTrades And lEntryRec1 > 0)
                 Dim tExitInfo As INSStops.TypeExitInfo = New INSStops.TypeExitInfo()
 
                 ' The trade's own exit bar caps how far CalculateExitEx may run.
                 tExitInfo.nExitBar = lExitRec1
 
+                ' A trade without positions must not take the previous trade's.
+                posList = Nothing
                 If tTrade IsNot Nothing Then
                     posList = New List(Of CPositionInfo)
 
@@ -179,7 +183,7 @@ Public Class CStops_SimplePositionTrailingProfit
                 PlotPolyLine(tExitInfo.nActiveBar, lExitRec1, afStopLevels, 0, afX, afY, anNumPoints, anStyleIndex, nPointSeriesIndex)
 
                 'Crank through the trades...
-                bMoreTrades = oSignals.GetNextTrade(lNextEntryRec, lEntryRec1, lExitRec1, lNextEntryRec, lNextExitRec, fEntryValue, bLong)
+                bMoreTrades = oSignals.GetNextTrade(lNextEntryRec, lEntryRec1, lExitRec1, lNextEntryRec, lNextExitRec, fEntryValue, bLong, tTrade)
             Loop
 
             PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, afX, afY, anNumPoints, anStyleIndex, nPointSeriesIndex, manLineColor, manLineStyle, manLineWidth)
