@@ -118,7 +118,9 @@ Public Class CStops_PositionFixedLoss
             ReDim afStopLevels(oDP.NumRec - 1)
 
             bFound = oSignals.GetNextTrade(0, nEntryBar, nNextExitBar, nNextEntryBar, nStopType, fInitStop, bLong, apoPositions)
-            ' Entry bar 0 ends plotting, since no bar before it exists to derive a stop from.
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bFound And nEntryBar = 0 Then bFound = oSignals.GetNextTrade(nNextEntryBar, nEntryBar, nNextExitBar, nNextEntryBar, nStopType, fInitStop, bLong, apoPositions)
             Do While bFound And (nEntryBar > 0)
                 Dim tExitInfo As INSStops.TypeExitInfo
 
@@ -126,6 +128,8 @@ Public Class CStops_PositionFixedLoss
                     .nExitBar = nNextExitBar
                 }
 
+                ' A trade without positions must not take the previous trade's.
+                colPositions = Nothing
                 If Not apoPositions Is Nothing Then
                     colPositions = New List(Of CPositionInfo)
                     For Each oPos As CPositionInfo In apoPositions
@@ -138,7 +142,7 @@ Public Class CStops_PositionFixedLoss
                 ' This draws from entry to the signal's exit bar, not to where this stop fired.
                 modPlotting.PlotPolyLine(nEntryBar, nNextExitBar, afStopLevels, 0, aafLineX, aafLineY, anLinePoints, anLineFlags, nLineCount)
 
-                bFound = oSignals.GetNextTrade(nNextEntryBar, nEntryBar, nNextExitBar, nNextEntryBar, nStopType, fInitStop, bLong)
+                bFound = oSignals.GetNextTrade(nNextEntryBar, nEntryBar, nNextExitBar, nNextEntryBar, nStopType, fInitStop, bLong, apoPositions)
             Loop
 
             modPlotting.PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, aafLineX, aafLineY, anLinePoints, anLineFlags, nLineCount, manLineColor, manLineStyle, manLineWidth)
