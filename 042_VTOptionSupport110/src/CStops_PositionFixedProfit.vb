@@ -395,13 +395,17 @@ Public Class CStops_PositionFixedProfit
 
 
             bRetVal = oSignals.GetNextTrade(0, lSignalRec, lExitRec, lNextEntryRec, lExitSignal, fEntryPrice, bIsLong, aoPosition)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bRetVal And lSignalRec = 0 Then bRetVal = oSignals.GetNextTrade(lNextEntryRec, lSignalRec, lExitRec, lNextEntryRec, lExitSignal, fEntryPrice, bIsLong, aoPosition)
 
-            ' Trades are walked in order until none is left or a trade starts at record 0.
+            ' Trades are walked in order until none is left.
             While (bRetVal And (lSignalRec > 0))
                 Dim tExitInfo As New INSStops.TypeExitInfo
                 tExitInfo.nExitBar = lExitRec
 
-                'Set up local collection object
+                'Set up local collection object (Nothing for a trade without positions)
+                colPositions = Nothing
                 If aoPosition IsNot Nothing Then
                     colPositions = New List(Of CPositionInfo)
 
@@ -416,7 +420,7 @@ Public Class CStops_PositionFixedProfit
                 CalculateExitEx(bIsLong, oDP, oIndicators, lSignalRec, fEntryPrice, False, anLongAdvisor, anShortAdvisor, colPositions, tExitInfo, afStopLevels)
 
                 PlotPolyLine(lSignalRec, lExitRec, afStopLevels, 0, afXArray, afYArray, alNumPointsInSeries, asConnectSeries, lNumPoints)
-                bRetVal = oSignals.GetNextTrade(lNextEntryRec, lSignalRec, lExitRec, lNextEntryRec, lExitSignal, fEntryPrice, bIsLong)
+                bRetVal = oSignals.GetNextTrade(lNextEntryRec, lSignalRec, lExitRec, lNextEntryRec, lExitSignal, fEntryPrice, bIsLong, aoPosition)
             End While
 
             'Plot the stops on the specified plot object
