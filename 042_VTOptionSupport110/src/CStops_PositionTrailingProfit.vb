@@ -138,13 +138,14 @@ Public Class CStops_PositionTrailingProfit
 
             ' Entries at record 0 are not processed, matching the lEntryRec check in
             ' CalculateExitEx.
-            While bSuccess And lEntryBar > 0
+            While bSuccess
+                If lEntryBar > 0 Then
                 Dim tFSInfoActive As INSStops.TypeExitInfo
 
                 tFSInfoActive = New INSStops.TypeExitInfo
                 tFSInfoActive.nExitBar = lExitBar
 
-                Dim colPositions As List(Of CPositionInfo)
+                Dim colPositions As List(Of CPositionInfo) = Nothing
                 If Not aoStopInfo Is Nothing Then
                     colPositions = New List(Of CPositionInfo)
                     For Each oPositionInfo As CPositionInfo In aoStopInfo
@@ -160,8 +161,9 @@ Public Class CStops_PositionTrailingProfit
                 ' Style 1 draws the unarmed segment and style 0 draws the armed segment after it.
                 PlotPolyLine(lEntryBar, tFSInfoActive.nActiveBar, afStopLevels, 1, afXs, afYs, alColors, aafStyles, lPlotMode)
                 PlotPolyLine(tFSInfoActive.nActiveBar, lExitBar, afStopLevels, 0, afXs, afYs, alColors, aafStyles, lPlotMode)
+                End If
 
-                bSuccess = oSignals.GetNextTrade(lSignalCookie, lEntryBar, lExitBar, lSignalCookie, lBarEval, fEntryPrice, bPriceActivated)
+                bSuccess = oSignals.GetNextTrade(lSignalCookie, lEntryBar, lExitBar, lSignalCookie, lBarEval, fEntryPrice, bPriceActivated, aoStopInfo)
             End While
 
             PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, afXs, afYs, alColors, aafStyles, lPlotMode, manLineColor, manLineStyle, manLineWidth)
@@ -417,7 +419,7 @@ GetProfit:
             ' The loss below entry value becomes the stop distance, parameter 1. For example, 1000
             ' minus 850 gives 150.
             Dim fOffsetValue As Single = CTradeStats.PositionValueAtEntry(colPositions) - dPositionValue
-            mafParamValue(1) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffsetValue)
+            mafParamValue(1) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffsetValue, 1)
 
         Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
@@ -428,6 +430,10 @@ GetProfit:
     ''' Used to calculate the param from the offset.
     ''' </summary>
     Private Function CalculateParamFromOffset(ByVal colPositions As List(Of CPositionInfo), ByVal oDP As CNSDPBase, ByVal lEntryRec As Integer, ByVal fOffset As Single) As Single
+        Return CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffset, 0)
+    End Function
+
+    Private Function CalculateParamFromOffset(ByVal colPositions As List(Of CPositionInfo), ByVal oDP As CNSDPBase, ByVal lEntryRec As Integer, ByVal fOffset As Single, ByVal nParamIndex As Integer) As Single
         ' Converts a position-value offset into mnUnit as the inverse of CalculateOffset. For
         ' example, 500 with margin 2000 gives 25 percent.
         Select Case mnUnit
@@ -436,7 +442,7 @@ GetProfit:
                 If dPosMargin <> 0 Then
                     Return fOffset * 100.0F / dPosMargin
                 Else
-                    Return mafParamValue(0)
+                    Return mafParamValue(nParamIndex)
                 End If
 
             Case enuPriceUnit.enuPriceUnitPoints
@@ -447,7 +453,7 @@ GetProfit:
                 If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
                     Return fOffset / fATR
                 Else
-                    Return mafParamValue(0)
+                    Return mafParamValue(nParamIndex)
                 End If
             Case enuPriceUnit.enuPriceUnitPip
                 If oDP.SymbolType = enuSymbolType.enuSymbolTypeForex Then
