@@ -197,9 +197,11 @@ Public Class CStops_Inactivity
 
             'Get first entry
             bExitVal = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bExitVal And lEntryRec = 0 Then bExitVal = oSignals.GetNextTrade(lNextStart, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
 
-            ' The loop ends when GetNextTrade returns False or gives an entry at bar 0 or earlier,
-            ' since the entry price reads bar lEntryRec - 1.
+            ' The loop ends when GetNextTrade returns False.
             Do While (bExitVal And lEntryRec > 0)
 
                 'Set entry price level
@@ -221,7 +223,7 @@ Public Class CStops_Inactivity
                 fStopLevel = GetStop(oDP, oIndicators, bLong, lEntryRec, fEntryValue)
 
                 PlotLine(lEntryRec, fStopLevel, lExitRec, fStopLevel, 0, aafFigX, aafFigY, alFigPts, anFigPtr, lExitIndex)
-                bExitVal = oSignals.GetNextTrade(lExitIndex, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
+                bExitVal = oSignals.GetNextTrade(lNextStart, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
 
             Loop
 
