@@ -88,8 +88,9 @@ Public Class CStops_TimeBoundary
                     ' lands on the first bar at or after that time.
                     If (oDP.Date(lPrevBar) < dStopExit) Then
                         lPrevBar = lPrevBar + 1
-                        ' With no following bar there is nothing to exit on, so no exit is set.
-                        If (lPrevBar >= oDP.NumRec) Then
+                        ' With no following bar, or one past the held exit, no exit is set: this
+                        ' rule only moves an exit earlier.
+                        If (lPrevBar >= oDP.NumRec Or lPrevBar > tExitInfo.nExitBar) Then
                             'out of data
                             Exit Sub
                         End If
@@ -141,10 +142,14 @@ Public Class CStops_TimeBoundary
             Do While (bTradeExists)
 
                 lExitBar = -1
-                tExitInfo.nExitBar = lExitBar
+                tExitInfo = Nothing
+                tExitInfo.nExitBar = lPeakBar
 
                 'only ONE condition is calculated.
                 CalculateExit(bLong, oDP, oIndicators, lEntryRec, 0, False, anLongAdvisor, anShortAdvisor, tExitInfo)
+                If (tExitInfo.nSigExit = enuStops.enuStopTimeBoundary) Then
+                    lExitBar = tExitInfo.nExitBar
+                End If
 
                 If (lExitBar > 0) Then
                     modStops.PlotLine(lExitBar, oDP.Close(lEntryRec), lExitBar, oDP.Close(lExitBar), False, afLine, afDate, anColor, anWidth, lPlotIndex)
