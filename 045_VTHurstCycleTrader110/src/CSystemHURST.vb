@@ -21,9 +21,9 @@ Public Class CSystemHURST
 		Try
 			
 			With Me
-				' Sums the maximum values of parameters 1, 3 and 5. The Single sum converts to
-				' Integer with banker's rounding, so 20 + 10 + 2.5 = 32.5 gives 32.
-				WarmupPeriod = (afMaxParm(1) + afMaxParm(3) + afMaxParm(5))
+				' Sums the maximum values of parameters 1, 3 and 6. The Single sum converts to
+				' Integer with banker's rounding.
+				WarmupPeriod = (afMaxParm(1) + afMaxParm(3) + afMaxParm(6))
 			End With
 			
 			
@@ -197,16 +197,17 @@ Public Class CSystemHURST
 		oFastMA.CalculateBands(oDP, oIndicators, afLineF, afTrafF)
 		
 		' Each band line gets a 3-bar simple average. Longs test the smoothed Traf lines
-		' (afLLine*) and shorts the smoothed Line values (afSLine*).
-		oIndicators.indSimpleMovAvg(nStartRec, lCount, afLineF, 3, afSLineF)
-		oIndicators.indSimpleMovAvg(nStartRec, lCount, afTrafF, 3, afLLineF)
+		' (afLLine*) and shorts the smoothed Line values (afSLine*). The averages run from record 0,
+		' as the bands do, so the first bars of a range that starts later are smoothed too.
+		oIndicators.indSimpleMovAvg(0, nEndRec + 1, afLineF, 3, afSLineF)
+		oIndicators.indSimpleMovAvg(0, nEndRec + 1, afTrafF, 3, afLLineF)
 		
-		oIndicators.indSimpleMovAvg(nStartRec, lCount, afLineS, 3, afSLineS)
-		oIndicators.indSimpleMovAvg(nStartRec, lCount, afTrafS, 3, afLLineS)
+		oIndicators.indSimpleMovAvg(0, nEndRec + 1, afLineS, 3, afSLineS)
+		oIndicators.indSimpleMovAvg(0, nEndRec + 1, afTrafS, 3, afLLineS)
 		
 		
 		'FIND CROSSINGS OF THE BANDS
-		For lIndex = nStartRec + lDurS + lShift + lCyclePeriodS To nEndRec
+		For lIndex = Math.Max(nStartRec, lDurS + lShift + lCyclePeriodS) To nEndRec
 			' Crossings start after the slow band's lookback: start 0, duration 20, shift 5 and
 			' cycle 10 give 35. Earlier flags stay False. A long needs the close less than
 			' fLongWidthMult ATRs above the smoothed fast band, with the slow and fast bands
