@@ -431,6 +431,8 @@ Class CTrendLine
 				madblCoefB1(nFit, lBars) = 0
 				madblCoefB2(nFit, lBars) = 0
 				madblCoefR2(nFit, lBars) = 0
+				madblCoefS2(nFit, lBars) = 0
+				madblCoefE2(nFit, lBars) = 0
 			Next 
 			madblDvarys(1, lBars) = 0
 			madblDvarys(2, lBars) = 0
