@@ -39,9 +39,9 @@ Public Sub SetTrendLineParameters(nMinBars As Short, nMaxBars As Short, fCorrel 
 
    ' An out-of-range minimum is ignored and the previous value is kept. The default is 5.
    If nMinBars >= 3 And nMinBars <= mlBARSMAX Then mlMinBars = nMinBars
-   ' The maximum is not range-checked here. CalcTrendline does nothing when it is below the
-   ' minimum.
-   mlMaxBars = nMaxBars
+   ' The maximum is capped at mlBARSMAX, the size of the outlier table and trend objects.
+   ' CalcTrendline does nothing when it is below the minimum.
+   mlMaxBars = IIf(nMaxBars > mlBARSMAX, mlBARSMAX, nMaxBars)
    moTrendFor.RSquared = fCorrel
    moTrendRev.RSquared = fCorrel
    
