@@ -178,12 +178,13 @@ Public Class CPatternGap3
             ReDim abIsBreakawayMeasuredDown(nEndRec)
             aHigh = oDP.ArrHigh
             aLow = oDP.ArrLow
-            Call MovingAverageGap(nStartRec, nEndRec, aHigh, aLow, afAvgGapUp, afAvgGapDown)
-            ' This keeps every lookback index non-negative. At i = slot 6 + slot 4 the average is
-            ' read at i - slot 4 - 1 = slot 6 - 1, and ValidParameters keeps slot 6 above 0.
-            ' Example: with window 10 and slot 4 = 2 the first bar is 12 and the average is read
-            ' at 9.
-            Dim firstRec As Integer = Math.Max(nStartRec, CInt(mafParamValue(6)) + CInt(mafParamValue(4)))
+            Call MovingAverageGap(nStartRec - CInt(mafParamValue(4)) - 1, nEndRec, aHigh, aLow, afAvgGapUp, afAvgGapDown)
+            ' This keeps every lookback index non-negative. At i = slot 6 + slot 4 + 1 the average
+            ' is read at i - slot 4 - 1 = slot 6, the first slot MovingAverageGap fills, and
+            ' ValidParameters keeps slot 6 above 0.
+            ' Example: with window 10 and slot 4 = 2 the first bar is 13 and the average is read
+            ' at 10.
+            Dim firstRec As Integer = Math.Max(nStartRec, CInt(mafParamValue(6)) + CInt(mafParamValue(4)) + 1)
             For i = firstRec To nEndRec
                 ' Direction is Down whenever the histogram is zero or negative.
                 aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
@@ -314,7 +315,7 @@ Public Class CPatternGap3
             aLow = oDP.ArrLow
             Call MovingAverageGap(0, oDP.NumRec - 1, aHigh, aLow, afAvgGapUp, afAvgGapDown)
             ' The same lookback rule as in FindPatterns applies, and run counts start at this bar.
-            For i = CInt(mafParamValue(6)) + CInt(mafParamValue(4)) To oDP.NumRec - 1
+            For i = CInt(mafParamValue(6)) + CInt(mafParamValue(4)) + 1 To oDP.NumRec - 1
                 aiDir(i) = IIf(aMACDHist(i) > 0, enuDirection.enuDirectionUp, enuDirection.enuDirectionDown)
                 If i > 0 Then
                     aiNum(i) = aiNum(i - 1) + 1
@@ -601,10 +602,10 @@ Public Class CPatternGap3
                     ' for a measured gap.
                     If anDir(.nStartRec) = enuDirection.enuDirectionUp And anNumBars(.nStartRec) >= mafParamValue(3) Then
                         'Exaustion gap
-                        If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) < (oDP.Low(nGapRec) + oDP.High(nGapRec - 1)) / 2 Then
-                            ' The close must be below the midpoint of Low(nGapRec) and
-                            ' High(nGapRec - 1). Example: with 52 and 50 the close must be under
-                            ' 51.
+                        If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) < (oDP.Low(.nStartRec + 1) + oDP.High(.nStartRec)) / 2 Then
+                            ' The close must be below the midpoint of Low(.nStartRec + 1) and
+                            ' High(.nStartRec), the two gap bars. Example: with 52 and 50 the
+                            ' close must be under 51.
                             .sPatternCode = "E"
                             atResults(nNumPatterns).afMeasurements(0) = 2
                             iMin = anNumBars(.nStartRec) - CInt(mafParamValue(3))
@@ -616,10 +617,10 @@ Public Class CPatternGap3
 
                 Case CPatternBase.enuSignalSign.enuShort
                     ' This mirrors the up case: the close must be above the midpoint of
-                    ' High(nGapRec) and Low(nGapRec - 1).
+                    ' High(.nStartRec + 1) and Low(.nStartRec).
                     If anDir(.nStartRec) = enuDirection.enuDirectionDown And anNumBars(.nStartRec) >= mafParamValue(3) Then
                         'Exaustion gap
-                        If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) > (oDP.High(nGapRec) + oDP.Low(nGapRec - 1)) / 2 Then
+                        If (CInt(mafParamValue(0)) = 0 Or CInt(mafParamValue(0)) = 3) AndAlso oDP.Close(nBrokeRec) > (oDP.High(.nStartRec + 1) + oDP.Low(.nStartRec)) / 2 Then
                             .sPatternCode = "E"
                             atResults(nNumPatterns).afMeasurements(0) = 2
                             iMin = anNumBars(.nStartRec) - CInt(mafParamValue(3))

@@ -90,6 +90,53 @@ Public Class PatternSystemTests
     End Sub
 
     ''' <summary>
+    ''' 45 bars, each opening 2% over the high before it, but bar 30 only 1% over bar 29. With the
+    ''' defaults (gap one bar back, twice the 20-bar average gap, or 5%) no gap is wide enough: not
+    ''' from the first bar, and not from bar 31 on, as a chart's update scans, where the 1% gap is
+    ''' taken against the average of the 2% gaps before it.
+    ''' </summary>
+    <Fact>
+    Public Sub TheGapPatternTakesEachGapAgainstTheAverageOfTheGapsBeforeIt()
+        Dim afOHLC As New List(Of Single)
+        Dim fHigh As Single = 10
+        For k As Integer = 0 To 44
+            Dim fLow As Single = fHigh * CSng(If(k = 30, 1.01, 1.02))
+            fHigh = fLow * 1.01F
+            afOHLC.AddRange({fLow, fHigh, fLow, fHigh})
+        Next
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+        Dim oPattern As New VTPatternsThree110.CPatternGap3
+
+        Assert.Empty(oPattern.FindPatterns(oDP, New VTIndi110.CIndicatorLib, Nothing, 0, 44))
+        Assert.Empty(oPattern.FindPatterns(oDP, New VTIndi110.CIndicatorLib, Nothing, 31, 44))
+    End Sub
+
+    ''' <summary>
+    ''' Closes rise ever faster from 20 (20 + 0.005 k * k) over bars 0 to 39, whose bars overlap, so
+    ''' the MACD histogram rises from bar 27 on. Bar 40 opens 6% over bar 39's high 27.905 (a common
+    ''' gap, found at bar 41 one bar on); bars 42 to 44 close at 29.2, inside the gap but over its
+    ''' midpoint (29.58 + 27.905) / 2 = 28.74: no exhaustion gap.
+    ''' </summary>
+    <Fact>
+    Public Sub AnExhaustionGapNeedsACloseUnderTheMidpointOfTheGapBars()
+        Dim afOHLC As New List(Of Single)
+        For k As Integer = 0 To 39
+            Dim fClose As Single = 20 + 0.005F * k * k
+            afOHLC.AddRange({fClose - 0.1F, fClose + 0.3F, fClose - 0.3F, fClose})
+        Next
+        afOHLC.AddRange({29.65, 30.1, 29.58, 30, 30, 30.3, 29.8, 30.2, 29.9, 30, 29, 29.2})
+        For k As Integer = 43 To 46
+            afOHLC.AddRange({29.2, 29.5, 29, 29.2})
+        Next
+        Dim oPattern As New VTPatternsThree110.CPatternGap3
+
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(New CMadeDP(Bars(afOHLC.ToArray())), New VTIndi110.CIndicatorLib, Nothing, 0, 46)
+
+        Assert.Equal({"Common Gap"}, atResults.Select(Function(t) t.sDescription))
+        Assert.Equal(New Date(2020, 2, 11), atResults(0).dEndDate)
+    End Sub
+
+    ''' <summary>
     ''' Closes fall a box a bar to 13 (bar 6), then rise; with box 1 and reversal 3 the falling
     ''' column holds bars 0 to 8 and the rising one starts at bar 9. Bar 7 engulfs the falling bar 6
     ''' (and with bar 8 makes a three outside up), and bar 11 engulfs the rising bar 10.
