@@ -319,6 +319,7 @@ Public Class CPatternConsolidations3
             Dim fStartHeight As Single
             Dim fEndHeight As Single
             Dim nNumPatterns As Integer
+            If atResults IsNot Nothing Then nNumPatterns = atResults.Length
 
             ' Both passes append to the same atResults and count. EliminateMultiplePatterns then
             ' receives the combined list.

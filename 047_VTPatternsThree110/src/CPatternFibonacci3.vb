@@ -214,6 +214,7 @@ Public Class CPatternFibonacci3
 
             If oDP Is Nothing Then Return Nothing
             If oDP.NumRec = 0 Then Return Nothing
+            If atResults IsNot Nothing Then nNumPatterns = atResults.Length
 
             nNumRec = oDP.NumRec
             adDate = oDP.ArrDate

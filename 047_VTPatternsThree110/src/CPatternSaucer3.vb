@@ -132,6 +132,7 @@ Public Class CPatternSaucer3
             Dim nXLowPivot As Integer, fLowPivot As Single, nXHighPivot As Integer, fHighPivot As Single, oCurrDP As COTDPBase = oDP
 
             nMovAvgLen = 14
+            If atResults IsNot Nothing Then nNumPatterns = atResults.Length
 
             If oDP Is Nothing OrElse oDP.NumRec = 0 Then Return Nothing
             nNumRec = oDP.NumRec
