@@ -449,7 +449,7 @@ Public Class CPatternTrendlines3
             ' The stored blob holds offsets from the first pivot, so nStartRec must be the
             ' pattern's start record.
             oBlob = CBlob.DecodeBlob(tResult.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-            If oBlob.bHasError Then
+            If oBlob Is Nothing OrElse oBlob.bHasError Then
                 Exit Sub
             End If
 
@@ -491,7 +491,7 @@ Public Class CPatternTrendlines3
                 If nStartRec >= 0 AndAlso nEndRec >= 0 Then
 
                     oBlob = CBlob.DecodeBlob(tRes.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-                    If Not oBlob.bHasError Then
+                    If oBlob IsNot Nothing AndAlso Not oBlob.bHasError Then
                         DrawPatternLines(oBlob, nStartRec, nEndRec, tRes.nDirection, tRes.nType, oPlot, oData, oIndicatorLib)
                     End If
 
