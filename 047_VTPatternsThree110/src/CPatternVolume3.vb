@@ -124,7 +124,7 @@ Public Class CPatternVolume3
             afVolume = oDP.ArrVolume
             Dim arrMeasurement() As Single
             Dim arrMovingAverageVolume() As Single
-            MovingAverageVolume(nStartRec, nEndRec, afVolume, arrMeasurement, arrMovingAverageVolume)
+            MovingAverageVolume(nStartRec - CInt(mafParamValue(3)) - 3, nEndRec, afVolume, arrMeasurement, arrMovingAverageVolume)
             Dim avgVol As Single
             Dim i As Integer
             ' The start of p4 + p3 + 3 puts nAvgVol - 2 = i - p3 - 3 at or above p4, the first
