@@ -1072,8 +1072,8 @@ Public Class CFormulaBuildingBlocksMgr
 
         'determine short name
         Select Case sClassName.ToUpper
-            ' afParams must hold at least one value, or two for CLinearRegressionMA; shorter
-            ' arrays throw.
+            ' afParams must hold at least one value, or two for CLinearRegressionMA and
+            ' CIndMovingAverageOfRSIIndicator; shorter arrays throw.
             Case "CHIGHESTVOLUME"
                 '                   highesthigh(V, n)
                 GetShortNameAndParamsArray = "HighestHigh(V, " & CStr(afParams(0)) & ")"
@@ -1097,6 +1097,9 @@ Public Class CFormulaBuildingBlocksMgr
             Case "CStandardErrorBands".ToUpper          'Sentinel doesn't have a Standard Error Bands
                 bFullName = False
                 GetShortNameAndParamsArray = ""
+            Case "CIndMovingAverageOfRSIIndicator".ToUpper
+                '                   sma(rsi(n1), n2)
+                GetShortNameAndParamsArray = "SMA(RSI(" & CStr(afParams(0)) & "), " & CStr(afParams(1)) & ")"
             Case Else
                 GetShortNameAndParamsArray = ""
         End Select
