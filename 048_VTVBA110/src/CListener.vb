@@ -37,8 +37,8 @@ Friend Class CListener : Inherits Diagnostics.TraceListener
 
         If Me.NeedIndent Then Me.WriteIndent()
 
-        ' A Nothing object throws NullReferenceException here.
-        moFrm.ShowDebugMessage(oObj.ToString, True)
+        ' A Nothing object is written as an empty string.
+        moFrm.ShowDebugMessage(Convert.ToString(oObj), True)
 
     End Sub
 
@@ -48,6 +48,8 @@ Friend Class CListener : Inherits Diagnostics.TraceListener
 
         moFrm.ShowDebugMessage(sMessage & vbCrLf, True)
 
+        Me.NeedIndent = True
+
     End Sub
 
     Public Overloads Overrides Sub WriteLine(oObj As Object)
@@ -55,7 +57,9 @@ Friend Class CListener : Inherits Diagnostics.TraceListener
 
         If Me.NeedIndent Then Me.WriteIndent()
 
-        moFrm.ShowDebugMessage(oObj.ToString & vbCrLf, True)
+        moFrm.ShowDebugMessage(Convert.ToString(oObj) & vbCrLf, True)
+
+        Me.NeedIndent = True
 
     End Sub
 
