@@ -354,6 +354,7 @@ Public Class CParserUtils
          soTmp = asVars(i).Trim
          If StrComp(soTmp, sVar, CompareMethod.Text) <> 0 AndAlso InStr(soTmp, sVar, CompareMethod.Text) >= 1 Then
             If Not ov0.Contains(soTmp) Then
+               bVarownWithinContainingVar = False
                For j = 0 To ov0.Count - 1
                   If InStr(soTmp, CStr(ov0(j)), CompareMethod.Text) >= 1 Then
                      ov0.Insert(j, soTmp)
@@ -643,7 +644,7 @@ Public Class CParserUtils
          End If
 
          ' nOldIndex counts how many chars of sOld have been matched in a row so far.
-         If Char.ToLower(sChar) = Char.ToLower(sOld.Chars(nOldIndex)) Then
+         If Char.ToLower(sChar) = Char.ToLower(sOld.Chars(nOldIndex)) AndAlso (nOldIndex > 0 OrElse i = 0 OrElse Not Char.IsLetterOrDigit(sLine.Chars(i - 1)) AndAlso sLine.Chars(i - 1) <> "_"c) Then
             nOldIndex = nOldIndex + 1
             If nOldIndex <> sOld.Length Then Continue For
 
@@ -680,7 +681,8 @@ matchfound1:
             If bInString AndAlso bOutString Then
                soTmpLine = soTmpLine.Replace(sToBeReplaced, sReplacement)
             Else
-               soTmpLine = ReplacePartOfString(i - sOld.Length + 1, i + 1, sLine, sToBeReplaced, sReplacement)
+               Dim nShift As Integer = soTmpLine.Length - sLine.Length
+               soTmpLine = ReplacePartOfString(i - sOld.Length + 1 + nShift, i + 1 + nShift, soTmpLine, sToBeReplaced, sReplacement)
             End If
 
             k = i
@@ -1583,7 +1585,11 @@ NewLine:
          soTmpLine = soTmpLine & sInputFile.Substring(nStartPos, nEndPos - nStartPos)
 
          ''''/////// trim off ' comment
+         Dim bQValid As Boolean
          poQ = soTmpLine.Trim.IndexOf("'")
+         Do While poQ <> -1 AndAlso IsNonQuoteCharPartOfString(soTmpLine.Trim, "'", poQ, bQValid)
+            poQ = soTmpLine.Trim.IndexOf("'", poQ + 1)
+         Loop
          If poQ <> -1 Then
             ' A whole-line comment is counted and skipped by reading the next line recursively.
             If poQ = 0 Then
@@ -1638,6 +1644,7 @@ NewLine:
          nNumOfLines = nNumOfLines + 1
          nIndex = sCode.IndexOf(vbCrLf, nIndex + 2)
       End While
+      If sCode.IndexOf(vbCrLf) <> -1 AndAlso Not sCode.EndsWith(vbCrLf) Then nNumOfLines = nNumOfLines + 1
 
       Return nNumOfLines
 
@@ -1819,13 +1826,13 @@ NewLine:
          ''''////// search the original lines for the expression
          ai = FindOriLines(sExp)
          If ai.Length = 0 Then Exit Sub
-         soTmp = "Line "
+         soTmp = "Line" & ":"
          nErrLine = CInt(ai(0))
          For i = 0 To ai.Length - 1
-            soTmp = soTmp & CInt(ai(i)) & ", "
+            soTmp = soTmp & CInt(ai(i)) & ";"
          Next
 
-         soTmp = soTmp & """" & sKey & """" & ",  " & sDesc
+         soTmp = soTmp & """" & sExp & """" & ",  " & sDesc
       End If
 
       ''''////////// the same expression with different descriptions is still allowed
@@ -1910,7 +1917,7 @@ NewLine:
    ''''''/////// the return value indicates whether the code has "return" statements
    Friend Function InitLineNumberAndCheckReturn(ByVal sFile As String, ByVal sConvtFile As String) As Boolean
       Dim bHasReturn As Boolean = False
-      Dim nOriLine, nConvLine, nUnderscoreStartPos As Integer
+      Dim nOriLine, nConvLine, nUnderscoreStartPos, nContLines, nContStart As Integer
 
       ' Per-file state is reset here, so this must run before the lookups that read these maps.
       mbIIFFlag = False
@@ -1928,6 +1935,7 @@ NewLine:
 
       Dim ni, sPos, j As Integer
       Dim sSubstr As String
+      Dim bQValid As Boolean
 
       ni = sFile.IndexOf(vbCrLf, j)
       nConvLine = sConvtFile.IndexOf(vbCrLf, nConvLine)
@@ -1947,12 +1955,17 @@ NewLine:
 
             ''''//////// for  ..._ ending lines
             If sSubstr.Trim.EndsWith("_") Then
+               nContStart = j
                sSubstr = ReadLine(sFile, j).Trim
                ni = j - 2
+               nContLines = (ni - nContStart - sFile.Substring(nContStart, ni - nContStart).Replace(vbCrLf, "").Length) \ 2
 
             End If
 
             sPos = sSubstr.IndexOf("'")
+            Do While sPos <> -1 AndAlso IsNonQuoteCharPartOfString(sSubstr, "'", sPos, bQValid)
+               sPos = sSubstr.IndexOf("'", sPos + 1)
+            Loop
             ' Only a comment after code is cut. A line starting with "'" keeps its text, and
             ' lookups skip keys that start with or contain "'".
             If sPos > 0 Then
@@ -1976,6 +1989,11 @@ NewLine:
 
          '''''''////////// this is for the original line.
          moSortedOriFile.Add(nOriLine, sSubstr)
+         Do While nContLines > 0
+            nOriLine = nOriLine + 1
+            moSortedOriFile.Add(nOriLine, "")
+            nContLines = nContLines - 1
+         Loop
 
 
          ''//////////////////// want line by line info
@@ -2224,8 +2242,8 @@ NewLine:
                sReturn = sLeft.Substring(0, sLeft.LastIndexOf(" "c))
                sLeft = sLeft.Substring(sLeft.LastIndexOf(" "c)).Trim
             Else
-               sReturn = sLeft.Substring(0, sLeft.LastIndexOf(":"c))
-               sLeft = sLeft.Substring(sLeft.LastIndexOf(":"c))
+               sReturn = sLeft.Substring(0, sLeft.LastIndexOf(":"c) + 1)
+               sLeft = sLeft.Substring(sLeft.LastIndexOf(":"c) + 1).Trim
             End If
 
             If sRight.IndexOf(":"c) <> -1 Then
@@ -2551,7 +2569,7 @@ ett:
 
    ''''' returns the name before the first matched parentheses pair, with or without square brackets
    Friend Function PickArrayVar(ByVal sexp As String, ByVal bwithbracket As Boolean, ByVal nLineNum As Integer) As String
-      Dim nPOpol, nPClor As Integer
+      Dim nPOpol, nPClor, nPStart As Integer
 
       sexp = RemoveOuterParentheses(sexp, True)
 
@@ -2561,6 +2579,7 @@ ett:
       End If
 
       Do
+         nPStart = nPOpol
          nPClor = FindClosingPosition(sexp, nPOpol)
          If nPClor = -1 AndAlso nPOpol = -2 Then Return Nothing
 
@@ -2568,9 +2587,9 @@ ett:
          If nPClor = -1 AndAlso nPOpol >= 0 Then
             AddToErrors(sexp, "missing closing )", nLineNum)
             Exit Do
-         ElseIf nPClor <> nPOpol AndAlso nPClor > 0 Then
+         ElseIf nPClor <> nPStart AndAlso nPClor > 0 Then
             ''''/// the first parentheses pair is matched
-            sexp = sexp.Substring(0, nPOpol)
+            sexp = sexp.Substring(0, nPStart)
             If bwithbracket Then
                Return sexp
             End If
@@ -3298,7 +3317,7 @@ xxxee:
       End If
 
 
-      sOperand = ReplaceStringWith(sOperand, " ", "")
+      sOperand = sOperand.Replace(" ", "")
 
       If IsNumeric(sOperand) Then Return True
 
@@ -3498,9 +3517,9 @@ xxxee:
          ''''////// the condition variable can be a combination of variables
          Dim soStr As String = CStr(moConditionVariableList.Item(i))
          If soStr.IndexOfAny(New Char() {"+"c, "-"c, "/"c, "*"c}) <> -1 Then
-            soTmp = InStrFn(CStr(moConditionVariableList.Item(i)), sName, New String() {" ", "+", "-", "*", "/", "(", ","}, New String() {" ", "+", "-", "*", "/", ")", ","})
+            soTmp = InStrFn(CStr(moConditionVariableList.Item(i)), sName, New String() {" ", "+", "*", "/", "(", ",", "-"}, New String() {" ", "+", "*", "/", ")", ",", "-"})
 
-            If Not soTmp Is Nothing AndAlso soTmp.Length > 1 Then
+            If Not soTmp Is Nothing AndAlso soTmp.Length > 0 Then
                Return True
             End If
          Else ''///// the simple case....
@@ -3981,15 +4000,15 @@ xxxee:
          sMid = sOriExp.Substring(nStart, nEnd - nStart)
       Else
          sLeft = ""
-         ' When nEnd reaches the last index, the window runs to the end of the string.
-         If nEnd < sOriExp.Length - 1 Then
+         ' When nEnd reaches the length of the string, the window runs to the end of the string.
+         If nEnd < sOriExp.Length Then
             sMid = sOriExp.Substring(0, nEnd)
          Else
             sMid = sOriExp.Substring(0, sOriExp.Length)
          End If
       End If
 
-      If nEnd < sOriExp.Length - 1 Then
+      If nEnd < sOriExp.Length Then
          sRight = sOriExp.Substring(nEnd, sOriExp.Length - nEnd)
       Else
          sRight = ""
