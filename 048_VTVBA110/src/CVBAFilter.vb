@@ -336,7 +336,7 @@ Public NotInheritable Class CVBAFilter
 #End Region
 
 #Region "Friend Subs/Functions"
-    Friend Shared Sub GetProcInfo(ByVal sFileName As String, ByRef sDelegateDeclaration As String, ByRef sParamID As String, ByRef bProcIsFunction As Boolean, ByVal sPlotFlag As String)
+    Friend Shared Sub GetProcInfo(ByVal sFileName As String, ByRef sDelegateDeclaration As String, ByRef sParamID As String, ByRef bProcIsFunction As Boolean, ByRef sPlotFlag As String)
         ' The template's function name is replaced by the file name, which must match the name
         ' GetDelegate searches for.
         sDelegateDeclaration = msPROCPLOT.Replace("_BooleanFunction", sFileName)
