@@ -16,7 +16,7 @@ Public NotInheritable Class CVBAIndicator
   Private ReadOnly matInitType() As Type = {GetType(IVBAPlottable)}
   Private ReadOnly matInitReturnType As Type = Nothing
 
-  Private ReadOnly matParamType() As Type = {GetType(Single())}
+  Private ReadOnly matParamType() As Type = {GetType(Single()), GetType(Boolean)}
   Private Const msPARAMID As String = "ByVal afParam() As Single"
   Private Const msPLOTFLAG As String = ", ByVal _bPlotFlag As Boolean"
   ''' <summary>
@@ -337,6 +337,7 @@ Public NotInheritable Class CVBAIndicator
         _PopObjects()
         Exit Sub
       End Try
+      Try
       ' The returned array is drawn as the "Default" line only when _Plotted is not set.
       If Not _Plotted Then
         If Not afPlotArray Is Nothing AndAlso afPlotArray.Length > 0 Then
@@ -360,7 +361,9 @@ Public NotInheritable Class CVBAIndicator
       End If
       ' This runs whether or not the default line was drawn.
       _PlotMultiple()
-      _PopObjects()
+      Finally
+        _PopObjects()
+      End Try
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)

@@ -451,10 +451,12 @@ Public NotInheritable Class CVBASystem
                 Return
             End Try
 
-            ' _PlotMultiple needs to be called before PopObjects.
-            _modPlot._PlotMultiple()
-
-            _modMain._PopObjects()
+            Try
+                ' _PlotMultiple needs to be called before PopObjects.
+                _modPlot._PlotMultiple()
+            Finally
+                _modMain._PopObjects()
+            End Try
 
         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & _
