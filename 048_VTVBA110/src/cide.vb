@@ -281,9 +281,9 @@ Public Class CIDE
                 IO.File.Delete(sFileFullPath)
             End If
 
-            ' The Temp copy name is built with the .txt extension whatever the script's own
-            ' extension.
-            sScriptCompiled = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY & "\" & System.IO.Path.GetFileNameWithoutExtension(sFileFullPath) & VBA_EXTENSION
+            ' The Temp copy name keeps the script's own file name and extension, as ParseDLL
+            ' writes it.
+            sScriptCompiled = modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TEMPDIRECTORY & "\" & System.IO.Path.GetFileName(sFileFullPath)
             If IO.File.Exists(sScriptCompiled) Then
                 IO.File.Delete(sScriptCompiled)
             End If
@@ -752,7 +752,7 @@ Public Class CIDE
 
                 For nCount = 0 To asDirectories.Length - 1
                     If Not IsReservedDirectory(asDirectories(nCount)) Then
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         ' And rather than AndAlso, so a failed project does not stop the remaining
                         ' folders from compiling; the result is False if any one of them failed.
                         bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, sProject, GetScriptFilesForProject(enuVBACompileProject.enuCompileUserDefined, sProject), enuVBACompileProject.enuCompileUserDefined, True, False, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
@@ -768,7 +768,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES)
 
                     For nCount = 0 To asDirectories.Length - 1
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         bCurrentSuccess = bCurrentSuccess And CompileDLL("Strategies" & sProject, "Strategies - " & sProject, GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, sProject), enuVBACompileProject.enuCompileStrategies, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
@@ -780,7 +780,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS)
 
                     For nCount = 0 To asDirectories.Length - 1
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         bCurrentSuccess = bCurrentSuccess And CompileDLL(sProject, RestoreFromUniqueVBAIdentifier(sProject), GetScriptFilesForProject(enuVBACompileProject.enuCompileLists, sProject), enuVBACompileProject.enuCompileLists, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
@@ -792,7 +792,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_COLORCHARTS)
 
                     For nCount = 0 To asDirectories.Length - 1
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileColorCharts, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
@@ -804,7 +804,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_TRADEPLANS)
 
                     For nCount = 0 To asDirectories.Length - 1
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileTradePlans, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
@@ -816,7 +816,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_SETUPS)
 
                     For nCount = 0 To asDirectories.Length - 1
-                        sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(nCount))
+                        sProject = System.IO.Path.GetFileName(asDirectories(nCount))
                         bCurrentSuccess = bCurrentSuccess And CompileDLLs(enuVBACompileProject.enuCompileSetups, sProject, bDebug, bStrict, bAllowPartialCompile, dKnownModified, bForce, sErrorLog)
                     Next nCount
                 End If
@@ -2486,7 +2486,7 @@ Public Class CIDE
                     asProjectDirectory = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_LISTS)
 
                     For nCount = 0 To asProjectDirectory.Length - 1
-                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileLists, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
+                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileLists, System.IO.Path.GetFileName(asProjectDirectory(nCount)))
                         ReDim Preserve asPaths(asPaths.Length + asFloatFunc.Length - 1)
                         Array.Copy(asFloatFunc, 0, asPaths, asPaths.Length - asFloatFunc.Length, asFloatFunc.Length)
                     Next nCount
@@ -2606,7 +2606,7 @@ Public Class CIDE
                     asProjectDirectory = IO.Directory.GetDirectories(modAppUtils.UserAppPath & VBA_DIRECTORY & VBA_STRATEGIES)
 
                     For nCount = 0 To asProjectDirectory.Length - 1
-                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, System.IO.Path.GetFileNameWithoutExtension(asProjectDirectory(nCount)))
+                        asFloatFunc = GetScriptFilesForProject(enuVBACompileProject.enuCompileStrategies, System.IO.Path.GetFileName(asProjectDirectory(nCount)))
                         ReDim Preserve asPaths(asPaths.Length + asFloatFunc.Length - 1)
                         Array.Copy(asFloatFunc, 0, asPaths, asPaths.Length - asFloatFunc.Length, asFloatFunc.Length)
                     Next nCount

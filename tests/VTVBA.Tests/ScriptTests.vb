@@ -86,4 +86,21 @@ Public Class ScriptTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ProjectFolderWithADotInItsNameIsCompiled()
+        Dim sFolder As String = Path.Combine(moFolder.Folder, "VBA", "Ideas.2024")
+        Directory.CreateDirectory(sFolder)
+        Dim sPath As String = moFolder.WriteScript("Ideas.2024", "BarRange", "#Indicator", "Return High - Low")
+        Try
+            Dim sErrors As String = Nothing
+            Assert.True(goIDE.Compile(enuVBACompileProject.enuCompileGlobal, "", False, False, False, False, Date.MinValue, sErrors), sErrors)
+            Assert.True(goIDE.Compile(enuVBACompileProject.enuCompileAllUserDefined, "", False, False, False, True, Date.MinValue, sErrors), sErrors)
+
+            ' Highs 12, 13, 14, 14 less lows 9, 10, 10, 12.
+            Assert.Equal(New Single() {3, 3, 4, 2}, Run(New CVBAIndicator(sPath, False)))
+        Finally
+            Directory.Delete(sFolder, True)
+        End Try
+    End Sub
+
 End Class
