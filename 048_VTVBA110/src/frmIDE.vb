@@ -1448,9 +1448,12 @@ Public Class frmIDE
             Return False
         End If
 
-        ' A node must be selected. A file node is replaced by its parent, the project.
+        ' With no selection the first root folder is used. A file node is replaced by its parent,
+        ' the project.
         oParent = TreeView1.SelectedNode
-        If Not (oParent.Parent Is Nothing) Then
+        If oParent Is Nothing Then
+            oParent = TreeView1.Nodes(0)
+        ElseIf Not (oParent.Parent Is Nothing) Then
             oParent = oParent.Parent
         End If
 
