@@ -126,7 +126,7 @@ Public Class frmSaveAs
 
     Private Function IsValidName(ByVal sNewName As String, ByRef sErrorMsg As String) As Boolean
         'Return true immediately if validation is off
-        If ValidationPattern.Length = 0 Then
+        If String.IsNullOrEmpty(ValidationPattern) Then
             Return True
         End If
 
@@ -238,8 +238,9 @@ Public Class frmSaveAs
         Dim sNativeInfo As String = String.Empty
         Try
             ' Typed characters are refused once the limit is reached. For example, with a limit of
-            ' 30 and 30 characters already entered, further keystrokes only beep.
-            If txtSaveAs.Text.Length >= mnMaxNameLength Then
+            ' 30 and 30 characters already entered, further characters beep unless text is selected;
+            ' control keys such as Backspace still work.
+            If txtSaveAs.Text.Length >= mnMaxNameLength AndAlso txtSaveAs.SelectionLength = 0 AndAlso Not Char.IsControl(e.KeyChar) Then
                 e.Handled = True
                 Beep()
             End If
