@@ -38,7 +38,7 @@ Public Class CSystemsLib
 
             Try
                 'used to identify this library in the UI
-                Name = "Chart Pattern Systems"
+                Name = "Candlestick Pattern Systems"
 
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
