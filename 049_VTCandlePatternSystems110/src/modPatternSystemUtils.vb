@@ -86,14 +86,14 @@ Module modPatternSystemUtils
                         ' with the same end bar. The scan stops at the first result that ends on a
                         ' different bar.
                         iRtn = i + 1
-                        Do While iRtn < UBound(atPatternResults) AndAlso oDP.FindRecordByDate(atPatternResults(iRtn).dEndDate) = nEndIndex
+                        Do While iRtn <= UBound(atPatternResults) AndAlso oDP.FindRecordByDate(atPatternResults(iRtn).dEndDate) = nEndIndex
                             nStartRec = oDP.FindRecordByDate(atPatternResults(iRtn).dStartDate)
                             If atPatternResults(iRtn).nDirection = CPatternBase.enuSignalSign.enuLong And IsSignal(nStartRec, nEndIndex, nMinLength, nMaxLength, nPatternPower, atPatternResults(iRtn), oPattern, sPatternCode, nTerm) Then
                                 bRetVal = True
                                 Exit Do
                             Else
                                 iRtn = iRtn + 1
-                                nStartRec = oDP.FindRecordByDate(atPatternResults(iRtn).dStartDate)
+                                If iRtn <= UBound(atPatternResults) Then nStartRec = oDP.FindRecordByDate(atPatternResults(iRtn).dStartDate)
                                 bRetVal = False
                             End If
                         Loop
