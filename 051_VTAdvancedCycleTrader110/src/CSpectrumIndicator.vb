@@ -193,10 +193,10 @@ Public Class CSpectrumIndicator
                     dCiCircular = 0
 
                     ' CONVERT i-th PERIOD IN i-th LINE IN SPECTRUM GRAPH TO CIRCULAR FREQUENCY
-                    dPeriod = 2 / (oParam.mnMinPeriod + nLine * (oParam.mnMaxPeriod - oParam.mnMinPeriod) / oParam.mnLines)
+                    dPeriod = 1 / (oParam.mnMinPeriod + nLine * (oParam.mnMaxPeriod - oParam.mnMinPeriod) / oParam.mnLines)
 
                     ' CALCULATE SPECTRUM POWER
-                    For nParamCount = 1 To oParam.mnParamCount - 1
+                    For nParamCount = 1 To oParam.mnParamCount
                         dCrCircular += adProjMat(nParamCount - 1) * Math.Cos(6.28 * dPeriod * nParamCount)
                         dCiCircular += adProjMat(nParamCount - 1) * Math.Sin(6.28 * dPeriod * nParamCount)
                     Next
