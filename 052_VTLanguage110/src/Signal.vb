@@ -395,7 +395,7 @@ Public Class Signal
                     Try
                         tSignalData.bExitSet = True
                         tSignalData.nExitRecord = nRec ' Note that the record exit could equal the bar position so if bar changes look for the record results
-                        If (nRec >= tSignalData.nTradeExitRec) And (nRec <= tSignalData.nTradeExitRec) Then
+                        If (nRec >= tSignalData.nTradeEntryRec) And (nRec <= tSignalData.nTradeExitRec) Then
                             tSignalData.nTradeExitRec = nRec
                         End If
                     Finally
