@@ -102,6 +102,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -179,6 +181,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -227,6 +231,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -270,6 +276,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -315,6 +323,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -360,6 +370,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -405,6 +417,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -481,6 +495,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -525,6 +541,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 
@@ -564,6 +582,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(If(afData Is Nothing, 0, afData.Length) - 1) {}
     End Try
   End Function
 #End Region
@@ -592,6 +612,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -624,6 +646,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -657,6 +681,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -687,6 +713,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -727,6 +755,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -773,6 +803,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -803,6 +835,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -835,6 +869,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -869,6 +905,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
@@ -902,6 +940,8 @@ Partial Public Module _modIndicators
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       modOTError.LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+      _SetVBAFailure(True)
+      Return New Single(SymbolData.NumRec - 1) {}
     End Try
   End Function
 
