@@ -54,6 +54,8 @@ Partial Public Module _modIndicators
 			' refers to the fault being handled. Anything the filter rejects propagates to the
 			' caller.
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
     <CProperty("IT_SLOPE", "VTIntrinsicTrend110.CIntrinsicTrendIndTrendSlope", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
@@ -64,6 +66,8 @@ Partial Public Module _modIndicators
             Return PluginData("Intrinsic Trend Slope", True, fMajorPivotSense, nPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
 	<CProperty("IT_STRENGTH", "VTIntrinsicTrend110.CIntrinsicTrendIndStrength", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
@@ -74,6 +78,8 @@ Partial Public Module _modIndicators
 			Return PluginData("Intrinsic Trend Strength", True, fMajorPivotSense, nPeriods)
 		Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
 
@@ -88,6 +94,8 @@ Partial Public Module _modIndicators
             Return PluginData("Ichi Conversion Line", True, nPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     <CProperty("IC_BASE", "VTIchiCloud110.CBaseLine", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
@@ -98,6 +106,8 @@ Partial Public Module _modIndicators
             Return PluginData("Ichi Base Line", True, nPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     ''' <summary>
@@ -112,6 +122,8 @@ Partial Public Module _modIndicators
             Return PluginData("Ichi Cloud", True, nConversionPeriods, nBasePeriods, nSpanBPeriods, nLeadShift)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     <CProperty("IC_LSB", "VTIchiCloud110.CIchiCloud", "Plugins", "", "", "", CProperty.enuLongsShorts.Shorts)> _
@@ -123,6 +135,8 @@ Partial Public Module _modIndicators
             Return PluginData("Ichi Cloud", False, nConversionPeriods, nBasePeriods, nSpanBPeriods, nLeadShift)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
 #End Region
@@ -140,6 +154,8 @@ Partial Public Module _modIndicators
             Return PluginData("Focused CCI", True, nMinPeriods, nMaxPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     <CProperty("FRSI", "VTAdvancedCycleTraderTwo110.CFocusedRelStrengthIndex", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
@@ -150,6 +166,8 @@ Partial Public Module _modIndicators
             Return PluginData("Focused RSI", True, nMinPeriods, nMaxPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     <CProperty("OSF", "VTAdvancedCycleTraderTwo110.COptiSmooth", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
@@ -160,6 +178,8 @@ Partial Public Module _modIndicators
             Return PluginData("OptiSmooth Filter", True, nPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     ''' <summary>
@@ -174,6 +194,8 @@ Partial Public Module _modIndicators
             Return PluginData("SmoothD", True, nShortPeriods, nMaxPeriods, nTriggerPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
 #End Region
@@ -191,6 +213,8 @@ Partial Public Module _modIndicators
 			Return PluginDataRS1("RS1 Smooth Strength", nPeriods, nSmoothingPeriods, nUnits, sRefSymbol)
 		Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
     ''' <summary>
@@ -249,6 +273,8 @@ Partial Public Module _modIndicators
 			Return PluginData("Money Flow", True, nPeriods)
 		Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
 	''' <summary>
@@ -262,6 +288,8 @@ Partial Public Module _modIndicators
 			Return PluginDataRelMom("Relative Momentum", nPeriods, sRefSymbol)
 		Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
 
@@ -313,6 +341,8 @@ Partial Public Module _modIndicators
 			Return PluginTradeScopeBias("TradeScope Bias", bSymbol, sTradeScopeName)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
     ''' <summary>
@@ -327,6 +357,8 @@ Partial Public Module _modIndicators
             Return PluginTradeScopeProbability("TradeScope Probability", bSymbol, nSegment, sTradeScopeName, True)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
     ''' <summary>
@@ -340,6 +372,8 @@ Partial Public Module _modIndicators
 			Return PluginTradeScopeProbability("TradeScope Probability", bSymbol, nSegment, sTradeScopeName, False)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
 		End Try
     End Function
     ''' <summary>
@@ -445,6 +479,8 @@ Partial Public Module _modIndicators
 			Return PluginData("MVX-15 Indicator", True, fSensitivity)
 		Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+			_SetVBAFailure(True)
+			Return New Single(SymbolData.NumRec - 1) {}
 		End Try
 	End Function
 #End Region
@@ -461,6 +497,8 @@ Partial Public Module _modIndicators
             Return PluginData("Double Stochastic", True, nRangePeriods, nEMAPeriods)
         Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sExceptionMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionMessage)
+            _SetVBAFailure(True)
+            Return New Single(SymbolData.NumRec - 1) {}
         End Try
     End Function
 #End Region
