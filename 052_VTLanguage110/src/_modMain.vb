@@ -53,6 +53,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
             ' if needed.
             mcolDP = New Dictionary(Of Integer, Stack(Of CStackData))(1000)
             moListener = oListener
+            moSig = New Signal
             ' Cache keys are compared ignoring case under the current culture.
             mcolDataArrays = New Dictionary(Of String, SortedList(Of String, DataArraysPC))(StringComparer.CurrentCultureIgnoreCase)
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
@@ -66,7 +67,7 @@ Imports oCSignals = ZenveLor.CSignalsBase
             moListener = Nothing
             mcolDP.Clear()
             mcolDataArrays.Clear()
-            ' moSig is not recreated by _Initialize.
+            ' moSig is recreated by _Initialize.
             moSig = Nothing
             mcolDataArrays = Nothing
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
@@ -839,8 +840,8 @@ Imports oCSignals = ZenveLor.CSignalsBase
                 mcolDataArrays.Add(sCacheId1, dictSecondary)
             End If
         Finally
-            ' The lock is released before the provider lookup and alignment. Those steps, and
-            ' SetDataArray below, run without holding moDataLock.
+            ' The lock is released before the provider lookup and alignment. Those steps run
+            ' without holding moDataLock; cache reads and SetDataArray below take it again.
             moDataLock.ReleaseWriterLock()
         End Try
 
@@ -851,13 +852,18 @@ Imports oCSignals = ZenveLor.CSignalsBase
         If oDPSymbol IsNot Nothing AndAlso oDPSymbol.NumRec Then
             ' After the timeout, the cached array is reused only if the provider's LastUpdated
             ' stamp still equals the one stored with it. Realignment is skipped in that case.
-            If bOutOfDate AndAlso oDPSymbol.LastUpdated = oCache.GetDataArrayDPLastUpdated(nField) Then
-                afData = oCache.GetDataArray(nField)
-                If afData IsNot Nothing AndAlso afData.Length = oDP.NumRec Then
-                    'Return DataArray
-                    Return afData
+            moDataLock.AcquireReaderLock(TIMEOUT)
+            Try
+                If bOutOfDate AndAlso oDPSymbol.LastUpdated = oCache.GetDataArrayDPLastUpdated(nField) Then
+                    afData = oCache.GetDataArray(nField)
+                    If afData IsNot Nothing AndAlso afData.Length = oDP.NumRec Then
+                        'Return DataArray
+                        Return afData
+                    End If
                 End If
-            End If
+            Finally
+                moDataLock.ReleaseReaderLock()
+            End Try
 
             'Get Data from this DP
             Select Case nField
@@ -884,7 +890,12 @@ Imports oCSignals = ZenveLor.CSignalsBase
         End If
 
         'Save DataArray to Cache
-        oCache.SetDataArray(nField, afReturn, If(oDPSymbol Is Nothing, #1/1/1900#, oDPSymbol.LastUpdated))
+        moDataLock.AcquireWriterLock(TIMEOUT)
+        Try
+            oCache.SetDataArray(nField, afReturn, If(oDPSymbol Is Nothing, #1/1/1900#, oDPSymbol.LastUpdated))
+        Finally
+            moDataLock.ReleaseWriterLock()
+        End Try
 
         'Return DataArray
         Return afReturn
