@@ -1843,15 +1843,17 @@ Partial Public Module _modPlot
             'If scales are flat within indicators limits, create empty space by creating an open space exactly one percent above and below the flat line
             If bNewArrays OrElse IsTwoArraySame(afMinScales, afMaxScales, nStart, nEnd) Then
                 If IsFlatLine(afMinScales, nStart, nEnd) Then
-                    ' The flat value is read from element 0 of the array, not from nStart. The
-                    ' whole array, not only the range, is refilled.
-                    If afMinScales(0) = 0 Then
+                    ' The flat value is read from element nStart of the array, the first bar of
+                    ' the range. The whole array, not only the range, is refilled.
+                    Dim fFlatMin As Single = afMinScales(nStart)
+                    Dim fFlatMax As Single = afMaxScales(nStart)
+                    If fFlatMin = 0 Then
                         InitSingleArray(afMinScales, -1)
                         InitSingleArray(afMaxScales, 1)
                     Else
 
-                        InitSingleArray(afMinScales, afMinScales(0) * 0.99F)
-                        InitSingleArray(afMaxScales, afMaxScales(0) * 1.01F)
+                        InitSingleArray(afMinScales, fFlatMin - Math.Abs(fFlatMin) * 0.01F)
+                        InitSingleArray(afMaxScales, fFlatMax + Math.Abs(fFlatMax) * 0.01F)
                     End If
                 End If
             End If
@@ -1893,6 +1895,7 @@ Partial Public Module _modPlot
         Dim nStart As Integer
         Dim nEnd As Integer
         Dim nFirst As Integer
+        Dim nSeed As Integer = -1
         If Not atPlots Is Nothing Then
             If atPlots.Length = 0 Then Exit Sub
 
@@ -1901,17 +1904,24 @@ Partial Public Module _modPlot
                 If Not atPlots(nCount).afValues Is Nothing AndAlso Not atPlots(nCount).afValues.Length = 0 Then
                     GetMinMax(nNumRec, atPlots(nCount), atPlots(nCount).nStartRec, atPlots(nCount).nEndRec)
                     If Not atPlots(nCount).bRealMinMax Then
-                        Call GetRealMinAndMaxArray(atPlots(nCount), atPlots(nCount).afScaleMinValue, atPlots(nCount).afScaleMaxvalue, True, nFirst, nEnd, True)
+                        Call GetRealMinAndMaxArray(atPlots(nCount), atPlots(nCount).afScaleMinValue, atPlots(nCount).afScaleMaxvalue, True, atPlots(nCount).nStartRec, Math.Min(atPlots(nCount).nEndRec, nNumRec - 1), True)
                     End If
                 End If
             Next
             'If this is first time - init vaiables
             If Not bScaleSet Then
-                ' This assigns references, so afMin and afMax now share the first line's scale
-                ' arrays. Later writes through them, such as the histogram levels below, also
-                ' change that line's own arrays.
-                afMin = atPlots(0).afScaleMinValue
-                afMax = atPlots(0).afScaleMaxvalue
+                ' This assigns references, so afMin and afMax now share the scale arrays of the
+                ' first line that has them. Later writes through them, such as the histogram
+                ' levels below, also change that line's own arrays.
+                For nCount = 0 To atPlots.Length - 1
+                    If atPlots(nCount).afScaleMinValue IsNot Nothing AndAlso atPlots(nCount).afScaleMaxvalue IsNot Nothing Then
+                        nSeed = nCount
+                        Exit For
+                    End If
+                Next
+                If nSeed = -1 Then Exit Sub
+                afMin = atPlots(nSeed).afScaleMinValue
+                afMax = atPlots(nSeed).afScaleMaxvalue
             End If
 
             'Handle all plots of type Histogram
@@ -1930,8 +1940,9 @@ Partial Public Module _modPlot
             Next
 
             'Step 2:  Get general min and max for the whole plot - based on value in step 1
-            nFirst = VelnoMex.modUtility.TIIf(bScaleSet, 0, 1)
+            nFirst = VelnoMex.modUtility.TIIf(bScaleSet, 0, nSeed + 1)
             For nCount = nFirst To atPlots.Length - 1
+                If atPlots(nCount).afScaleMinValue Is Nothing OrElse atPlots(nCount).afScaleMaxvalue Is Nothing Then Continue For
                 'get true chart start
                 nStart = atPlots(nCount).nStartRec
 

@@ -127,4 +127,25 @@ Public Class LanguageTests
         Assert.Equal(New Object() {1, 5.0F, 3, 7.0F}, aoTrend.Skip(1).Take(4).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' A flat line below zero gets a scale one percent either side of it, the low end under the
+    ''' high one: -5 gives -5.05 to -4.95.
+    ''' </summary>
+    <Fact>
+    Public Sub AFlatLineBelowZeroIsScaledAroundIt()
+        Dim oPlot As New CRecordingPlot
+        Run(CMadeSeries.FromCloses(10, 11, 12), oPlot,
+            Function(o)
+                _modPlot.PushPlotFlag(True)
+                _modPlot.Plot("Flat", New Single() {-5, -5, -5}, Color.Red, 1)
+                _modPlot.PopPlotFlag()
+                _modPlot._PlotMultiple()
+                Return o
+            End Function)
+
+        Dim aoScale() As Object = oPlot.Calls.Single(Function(c) CStr(c(0)) = "ScaleAuto")
+        Assert.Equal(New Single() {-5.05F, -5.05F, -5.05F}, CType(aoScale(1), Single()).Select(Function(f) CSng(Math.Round(f, 4))).ToArray())
+        Assert.Equal(New Single() {-4.95F, -4.95F, -4.95F}, CType(aoScale(2), Single()).Select(Function(f) CSng(Math.Round(f, 4))).ToArray())
+    End Sub
+
 End Class
