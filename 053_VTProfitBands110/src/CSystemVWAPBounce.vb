@@ -258,7 +258,7 @@ Public Class CSystemVWAPBounce
     ''' </summary>
     Friend Function TestVWAPLevel(ByVal bLong As Boolean, ByVal fVWAPLevel As Single, ByVal oDP As CNSDPBase, ByVal fCushionSize As Single, ByVal fTriggerDistance As Single, ByVal fAnchorSize As Single, ByVal nAnchorLookback As Integer, ByVal nTriggerTime As Integer, ByVal nATRPeriod As Integer, ByVal bBreakOutSystem As Boolean, ByVal fARMLevel As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByRef anARMRec() As Integer, ByRef anSignalRec() As Integer, ByRef afTrigger() As Single, ByRef afCushionValue() As Single, ByRef fARMValue As Single, ByVal bReversalSystem As Boolean) As Boolean
 
-        '0985-#6 ONLY LOOK FOR 10 EVENTS
+        '0985-#6 ROOM FOR 10 EVENTS; THE ARRAYS GROW WHEN FULL
         ReDim anARMRec(0 To 10)
         ReDim anSignalRec(0 To 10)
         ReDim afTrigger(0 To 10)
@@ -334,13 +334,12 @@ Public Class CSystemVWAPBounce
                             afTrigger(nEventCount) = fLine
                             afCushionValue(nEventCount) = fCushion
                             nEventCount += 1
-                            ' At the tenth event the arrays grow from 11 to 21 slots; this happens
-                            ' only once.
-                            If nEventCount = 10 Then
-                                ReDim Preserve anARMRec(0 To 20)
-                                ReDim Preserve anSignalRec(0 To 20)
-                                ReDim Preserve afTrigger(0 To 20)
-                                ReDim Preserve afCushionValue(0 To 20)
+                            ' Whenever the arrays are full they grow to roughly twice their size.
+                            If nEventCount = anARMRec.Length Then
+                                ReDim Preserve anARMRec(0 To 2 * nEventCount)
+                                ReDim Preserve anSignalRec(0 To 2 * nEventCount)
+                                ReDim Preserve afTrigger(0 To 2 * nEventCount)
+                                ReDim Preserve afCushionValue(0 To 2 * nEventCount)
                             End If
                             ' The For loop then steps past the signal bar, so the bars of one
                             ' event are not scanned for another.
@@ -355,8 +354,8 @@ Public Class CSystemVWAPBounce
             Return False
         End If
 
-        ' With 10 or more events the arrays keep all 21 slots, and unfilled slots stay 0.
-        If nEventCount < 10 Then
+        ' The arrays are trimmed to exactly the number of events found.
+        If nEventCount < anARMRec.Length Then
             ReDim Preserve anARMRec(0 To nEventCount - 1)
             ReDim Preserve anSignalRec(0 To nEventCount - 1)
             ReDim Preserve afTrigger(0 To nEventCount - 1)
@@ -526,16 +525,19 @@ Public Class CSystemVWAPBounce
 
             Dim i As Integer, j As Integer
 
-            ' Once nLineIndex reaches nNumLevels - 1, X and Y of every slot move down one place
-            ' and the new line goes in the last slot. Only X and Y are shifted; the other arrays
-            ' are written at slot j alone.
-            If nLineIndex >= nNumLevels - 1 Then '[nLineIndex >= nNumLevels - 1] would start going below the zero index on Redim
+            ' Once nLineIndex reaches nNumLevels, X, Y, colour, style and width of every slot move
+            ' down one place and the new line goes in the last slot. The other arrays are written
+            ' at slot j alone.
+            If nLineIndex >= nNumLevels Then
                 j = nNumLevels - 1
                 For i = 1 To j
                     afX(i - 1, 0) = afX(i, 0)
                     afX(i - 1, 1) = afX(i, 1)
                     afY(i - 1, 0) = afY(i, 0)
                     afY(i - 1, 1) = afY(i, 1)
+                    If anLineColor IsNot Nothing Then anLineColor(i - 1) = anLineColor(i)
+                    If anLineStyle IsNot Nothing Then anLineStyle(i - 1) = anLineStyle(i)
+                    If anLineWidth IsNot Nothing Then anLineWidth(i - 1) = anLineWidth(i)
                 Next
             Else
                 j = nLineIndex
