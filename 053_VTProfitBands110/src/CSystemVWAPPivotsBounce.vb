@@ -241,6 +241,11 @@ Public Class CSystemVWAPPivotsBounce
         Dim anCushion_LineStyleIndex() As Short = Nothing
         Dim anActive_LineColor() As Integer = Nothing
         Dim anCushion_LineColor() As Integer = Nothing
+        Dim anAnchor1_LineBox() As Integer = Nothing
+        Dim anAnchor1_LineStyleIndex() As Short = Nothing
+        Dim anAnchor1_LineColor() As Integer = Nothing
+        Dim aeAnchor1_LineStyle() As ZenveLor.enuLineStyle = Nothing
+        Dim anAnchor1_LineWidth() As Short = Nothing
 
         Dim nActive_Index As Integer
         Dim fActive_Level As Single
@@ -290,9 +295,9 @@ Public Class CSystemVWAPPivotsBounce
                                     '** Anchor Line
                                     AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
                                                 afAnchorValue(nNumSignals), afAnchor1X, _
-                                                afAnchor1Y, anActive_LineBox, anAnchor1_NumPoints, _
-                                                anActive_LineStyleIndex, anActive_LineColor, _
-                                                aeActive_LineStyle, anActive_LineWidth, _
+                                                afAnchor1Y, anAnchor1_LineBox, anAnchor1_NumPoints, _
+                                                anAnchor1_LineStyleIndex, anAnchor1_LineColor, _
+                                                aeAnchor1_LineStyle, anAnchor1_LineWidth, _
                                                 nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
                                     '** Cushion Line
                                     AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
@@ -341,9 +346,9 @@ Public Class CSystemVWAPPivotsBounce
                         '** Anchor Line
                         AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
                                     afAnchorValue(nNumSignals), afAnchor1X, _
-                                    afAnchor1Y, anActive_LineBox, anAnchor1_NumPoints, _
-                                    anActive_LineStyleIndex, anActive_LineColor, _
-                                    aeActive_LineStyle, anActive_LineWidth, _
+                                    afAnchor1Y, anAnchor1_LineBox, anAnchor1_NumPoints, _
+                                    anAnchor1_LineStyleIndex, anAnchor1_LineColor, _
+                                    aeAnchor1_LineStyle, anAnchor1_LineWidth, _
                                     nAnchor1_Index, nLineColor, (ZenveLor.enuLineStyle.enuLineStyleDash), 1, anMaxLine)
                         '** Cushion Line
                         AddPlotLine(anARMRec(nNumSignals), anSignalRec(nNumSignals), _
@@ -372,12 +377,12 @@ Public Class CSystemVWAPPivotsBounce
 
                 '** PLOT
                 If nAnchor1_Index > 0 Then
-                    ' The anchor group reuses the active group's box, style, colour and width
-                    ' arrays, and keeps its own points and count.
-                    oPlot.PlotPriceMultiPolyLine(afAnchor1X, afAnchor1Y, anActive_LineBox, _
-                                                 anAnchor1_NumPoints, anActive_LineStyleIndex, _
-                                                 nAnchor1_Index, anActive_LineColor, aeActive_LineStyle, _
-                                                 anActive_LineWidth)
+                    ' The anchor group keeps its own box, style, colour and width
+                    ' arrays, and its own points and count.
+                    oPlot.PlotPriceMultiPolyLine(afAnchor1X, afAnchor1Y, anAnchor1_LineBox, _
+                                                 anAnchor1_NumPoints, anAnchor1_LineStyleIndex, _
+                                                 nAnchor1_Index, anAnchor1_LineColor, aeAnchor1_LineStyle, _
+                                                 anAnchor1_LineWidth)
                 End If
                 If nCushion_Index > 0 Then
                     oPlot.PlotPriceMultiPolyLine(afCushionX, afCushionY, anCushion_LineBox, _
@@ -712,10 +717,10 @@ Public Class CSystemVWAPPivotsBounce
 
             Dim nNDX, nLastNDX As Integer
 
-            ' Once nLineIndex reaches nNumLevels - 1, every new line shifts the X and Y rows down
+            ' Once nLineIndex reaches nNumLevels, every new line shifts the X and Y rows down
             ' one and overwrites the last row, dropping the oldest line. The attribute arrays are
             ' not shifted.
-            If nLineIndex >= nNumLevels - 1 Then
+            If nLineIndex >= nNumLevels Then
                 nLastNDX = nNumLevels - 1
                 For nNDX = 1 To nLastNDX
                     '-----------------------------------------------------
