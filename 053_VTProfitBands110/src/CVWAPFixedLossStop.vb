@@ -502,10 +502,10 @@ Public Class CVWAPFixedLossStop
         End If
 
         ' No band hit
-        ' If there were not bands then return false, 
-        ' otherwise, since we returned a fake band we will
-        ' base the stop on that band.
-        Return afEntryBand IsNot Nothing
+        ' No band line was found at the entry bar, so return false
+        ' whatever bands the caller passed in, since no stop can
+        ' be based on this entry bar.
+        Return False
 
     End Function
 
