@@ -190,12 +190,12 @@ Public Class CVWAPIndicator
                 End If
             Next
 
-            ' Start from the first bar
-            nFrom = 1
+            ' Start from the first valid boundary, or from bar 1 if none was found
+            If nFrom < 0 Then nFrom = 1
 
             ' Now plot each line segmemt
             For nBar = 1 To nNumRec - 1
-                ' This is false only at bar 1, so a change between bars 0 and 1 never opens a
+                ' This is false up to and including bar nFrom, so no change before nFrom opens a
                 ' segment. After that, nFrom is at most nBar - 1.
                 If nBar - 1 >= nFrom Then
 
