@@ -566,6 +566,13 @@ Const CLASS_NAME = "CLSDalriza.INSLoadSave_SaveData"
                 ' The merged count may exceed nBarsToSave; only the newest nBarsToSave bars are
                 ' kept.
                 If lExistNumRec > nBarsToSave Then
+                    adExistDate = CType(adExistDate.Clone(), Date())
+                    afExistOpen = CType(afExistOpen.Clone(), Single())
+                    afExistHigh = CType(afExistHigh.Clone(), Single())
+                    afExistLow = CType(afExistLow.Clone(), Single())
+                    afExistClose = CType(afExistClose.Clone(), Single())
+                    afExistVolume = CType(afExistVolume.Clone(), Single())
+                    afExistOpenInt = CType(afExistOpenInt.Clone(), Single())
                     CutArrays(nBarsToSave, adExistDate, afExistOpen, afExistHigh, afExistLow, afExistClose, _
                                         afExistVolume, afExistOpenInt, lExistNumRec)
                     lExistNumRec = nBarsToSave
@@ -942,6 +949,7 @@ Private Sub CheckVersion(ByVal sDatabasePath As String, ByVal sDatabaseName As S
 
     sDatabasePathAndName = sDatabasePath & sDatabaseName
     sCon = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDatabasePathAndName
+    Try
     db.CursorLocation = ADODB.CursorLocationEnum.adUseClient
     ' A missing file, or one without a Version table, is replaced by the SYMDATAMDBREPLACEMENT
     ' copy from the same folder.
@@ -1009,6 +1017,11 @@ Private Sub CheckVersion(ByVal sDatabasePath As String, ByVal sDatabaseName As S
 
     rs.Close()
     db.Close()
+
+    Finally
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
+        If db.State = ADODB.ObjectStateEnum.adStateOpen Then db.Close()
+    End Try
 
 End Sub
 

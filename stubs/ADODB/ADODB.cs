@@ -112,6 +112,8 @@ namespace ADODB
             Attach(DAO.Recordset.ForQuery(cn.Open_, sql, sql, null, (int)DAO.RecordsetTypeEnum.dbOpenDynaset, 0, true), LockType == LockTypeEnum.adLockReadOnly);
         }
 
+        public int State { get { return rs == null ? (int)ObjectStateEnum.adStateClosed : (int)ObjectStateEnum.adStateOpen; } }
+
         public bool EOF { get { return Dao.EOF; } }
         public int RecordCount { get { return Dao.RecordCount; } }
         public bool BOF { get { return Dao.BOF; } }

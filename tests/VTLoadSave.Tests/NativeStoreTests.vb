@@ -73,4 +73,27 @@ Public Class NativeStoreTests
         oStore.Terminate()
     End Sub
 
+    ''' <summary>
+    ''' A new symbol saved with more bars than are kept: the newest nBarsToSave are stored, and the
+    ''' caller's own arrays come back as they went in.
+    ''' </summary>
+    <Fact>
+    Public Sub SavingMoreBarsThanAreKeptLeavesTheCallersBarsAlone()
+        ProgramFolder.Prepare()
+        Dim oStore As INSLoadSave = New CLSDalriza
+        Dim afOpen(), afHigh(), afLow(), afClose(), afVolume(), afOpenInt() As Single
+        Dim adDate() As Date = Bars(#6/3/2024#, 5, 20, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
+        Assert.Equal(3, oStore.SaveData("ORCL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "ORCL", "", enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1, False, 5,
+                                        adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, 3, #6/3/2024#))
+        Assert.Equal({#6/3/2024#, #6/4/2024#, #6/5/2024#, #6/6/2024#, #6/7/2024#}, adDate)
+        Assert.Equal({20.0F, 21, 22, 23, 24}, afOpen)
+
+        Dim adRead() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single
+        Assert.Equal(3, oStore.LoadData("ORCL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuRT, 100, Now, enuPeriodicity.enuPeriodDaily, 1,
+                                        adRead, afO, afH, afL, afC, afV, afOI, Nothing, Nothing))
+        Assert.Equal({#6/5/2024#, #6/6/2024#, #6/7/2024#}, adRead)
+        Assert.Equal({22.0F, 23, 24}, afO)
+        oStore.Terminate()
+    End Sub
+
 End Class
