@@ -1184,7 +1184,7 @@ Public Class CLSMetaStock
     Private Sub WriteMasterFile()
         Dim nIndex As Integer
 
-        If mtHeader.nNumSymbols <= 0 Then
+        If mtHeader.nNumSymbols < 0 Then
             Exit Sub
         End If
 
@@ -1336,7 +1336,7 @@ Public Class CLSMetaStock
     Private Sub WriteXMasterFile()
         Dim nIndex As Integer
 
-        If mtXHeader.nNumSymbols <= 0 Then
+        If mtXHeader.nNumSymbols < 0 Then
             Exit Sub
         End If
 
@@ -1704,7 +1704,7 @@ Public Class CLSMetaStock
         oReader.Close()
         oStream.Close()
 
-        If (n < (m - 1)) Then
+        If (n < m) Then
             ReDim Preserve adDate(n - 1)
             ReDim Preserve afOpen(n - 1)
             ReDim Preserve afHigh(n - 1)
@@ -1763,7 +1763,7 @@ Public Class CLSMetaStock
                 dExistingRecDate = ConvertMSDate2VBDate(tRecord.abDate)
                 If (adDate(0) >= dExistingRecDate) Then
                     ' an update or an insert
-                    m = n + TIIf(adDate(0) > dExistingRecDate, 1, 0)
+                    m = n - 1 + TIIf(adDate(0) > dExistingRecDate, 1, 0)
                     Exit For
                 End If
             Next n
@@ -1835,7 +1835,7 @@ Public Class CLSMetaStock
             nRecSize = 24   'Num Fields=6
         End If
 
-        oStream = New FileStream(sPath, FileMode.Open, FileAccess.ReadWrite)
+        oStream = New FileStream(sPath, FileMode.Open, FileAccess.Read)
         oReader = New BinaryReader(oStream)
 
         ' Assign to tHeader, nNumRec
@@ -1878,7 +1878,7 @@ Public Class CLSMetaStock
         oReader.Close()
         oStream.Close()
 
-        If (n < (m - 1)) Then
+        If (n < m) Then
             ReDim Preserve adDate(n - 1)
             ReDim Preserve afOpen(n - 1)
             ReDim Preserve afHigh(n - 1)
@@ -1939,7 +1939,7 @@ Public Class CLSMetaStock
                 dExistingRecDate = ConvertMSDate2VBDate(tRecord.abDate)
                 If (adDate(0) >= dExistingRecDate) Then
                     ' an update or an insert
-                    m = n + CShort(IIf(adDate(0) > dExistingRecDate, 1, 0))
+                    m = n - 1 + CShort(IIf(adDate(0) > dExistingRecDate, 1, 0))
                     Exit For
                 End If
             Next n
@@ -2052,7 +2052,7 @@ Public Class CLSMetaStock
         oStream.Close()
 
 
-        If (n < (m - 1)) Then
+        If (n < m) Then
             ReDim Preserve adDate(n - 1)
             ReDim Preserve afOpen(n - 1)
             ReDim Preserve afHigh(n - 1)
@@ -2113,7 +2113,7 @@ Public Class CLSMetaStock
                 dExistingRecDate = ConvertMSDate2VBDate(tRecord.abDate)
                 If (adDate(0) >= dExistingRecDate) Then
                     ' an update or an insert
-                    m = n + CShort(IIf(adDate(0) > dExistingRecDate, 1, 0))
+                    m = n - 1 + CShort(IIf(adDate(0) > dExistingRecDate, 1, 0))
                     Exit For
                 End If
             Next n
@@ -2473,8 +2473,8 @@ Public Class CLSMetaStock
             mbDataHeader = True
 
             If bXmaster Then
-                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLong(Now())
-                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(Now())
+                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLongEx(Now())
+                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(Now())
 
                 WriteDataHeader(nIndex, True, 0)
                 WriteSingleXMasterRecord(nIndex)
@@ -2486,6 +2486,7 @@ Public Class CLSMetaStock
                 WriteDataHeader(nIndex, False, 0)
                 WriteSingleMasterRecord(nIndex)
             End If
+            DeleteAllRecords = True
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -2525,7 +2526,7 @@ Public Class CLSMetaStock
                 Exit Function
             End If
 
-            DeleteRecords(nIndex, nNumRec, bXmaster, dEndDate)
+            DeleteRecordsByNum = DeleteRecords(nIndex, nNumRec, bXmaster, dEndDate)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -2723,11 +2724,11 @@ Public Class CLSMetaStock
             ' Delete this record if the date lies in the start and EndDate
             If bXmaster Then
                 If tMidTime >= nNumRec - 1 Then
-                    matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLong(Now())
-                    matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(Now())
+                    matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLongEx(Now())
+                    matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(Now())
                     WriteDataHeader(nIndex, True, 0)
                 Else
-                    matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(dDate)
+                    matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(dDate)
                     WriteDataHeader(nIndex, True, tMidTime + 1)
                 End If
 
@@ -2913,15 +2914,19 @@ Public Class CLSMetaStock
         mbDataHeader = True
 
 
-        nTotalNumRec = RecordsCount("", nIndex)
+        If bXMaster Then
+            nTotalNumRec = RecordsCount(CString2VB(matXSymbols(nIndex).sSymbol), -1)
+        Else
+            nTotalNumRec = RecordsCount("", nIndex)
+        End If
         If bXMaster Then
             If bAll Then
-                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLong(Now())
-                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(Now())
+                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLongEx(Now())
+                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(Now())
 
                 WriteDataHeader(nIndex, True, 0)
             Else
-                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(dDate)
+                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(dDate)
 
                 WriteDataHeader(nIndex, True, nTotalNumRec - nNumRec)
 
@@ -2968,7 +2973,7 @@ Public Class CLSMetaStock
             Dim sPath As String, nNumFields As Integer
 
             ' bAll is returned as true if user wants to delete all records
-            ' from this symbol. This will be true if nRec is greater than the
+            ' from this symbol. This will be true if nRec is at least the
             ' total number of records in file
             If bXmaster Then
                 sPath = msPath & "\F" & matXSymbols(nIndex).nFileNum.ToString & ".mwd"
@@ -3051,7 +3056,7 @@ Public Class CLSMetaStock
         nMax = tHeader.nNumRec - 1
 
         If nRec > 0 Then
-            If nRec > nMax Then
+            If nRec >= nMax Then
                 bALL = True
                 Exit Sub
             End If
@@ -3121,7 +3126,7 @@ Public Class CLSMetaStock
         nMax = tHeader.nNumRec - 1
 
         If nRec > 0 Then
-            If nRec > nMax Then
+            If nRec >= nMax Then
                 bALl = True
                 Exit Sub
             End If
@@ -3188,7 +3193,7 @@ Public Class CLSMetaStock
         nMax = tHeader.nNumRec - 1
 
         If nRec > 0 Then
-            If nRec > nMax Then
+            If nRec >= nMax Then
                 bAll = True
                 Exit Sub
             End If
@@ -3223,7 +3228,7 @@ Public Class CLSMetaStock
         End Get
         Private Set(ByVal dDate As Date)
             If bXmaster Then
-                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLong(dDate)
+                matXSymbols(nIndex).lStartDate = ConvertVBDate2MSLongEx(dDate)
             Else
                 ConvertVBDate2MSDate(dDate, matSymbols(nIndex).abStartDate)
             End If
@@ -3247,7 +3252,7 @@ Public Class CLSMetaStock
         End Get
         Private Set(ByVal dDate As Date)
             If bXmaster Then
-                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLong(dDate)
+                matXSymbols(nIndex).lEndDate = ConvertVBDate2MSLongEx(dDate)
             Else
                 ConvertVBDate2MSDate(dDate, matSymbols(nIndex).abEndDate)
             End If
@@ -3519,6 +3524,7 @@ Public Class CLSMetaStock
             If ((bAlreadyAdj And Not bReverse) Or (Not bAlreadyAdj And bReverse)) Then
                 ' Needs no adjustment - don't adjust
                 ' this data
+                oReader.Close()
                 Exit Sub
             End If
 
@@ -3531,20 +3537,22 @@ Public Class CLSMetaStock
             Dim bAll As Boolean
 
             If lTotalNumRec > 0 Then
+                oReader.BaseStream.Position = 0
+                Dim lSplitRec As Integer = GetRecordIndexByDate(oReader, nNumField, dteSplit, Nothing)
                 For lCtr = 1 To lTotalNumRec
                     ' Load the whole record
                     Select Case nNumField
                         Case 7, 127            'This should always be 7 (otherwise, non-standard)
                             bAll = False
-                            GetRecordField7(oReader, lCtr, dteStartRec, sngOpen, _
+                            GetRecordField7(oReader, lTotalNumRec - lCtr - 1, dteStartRec, sngOpen, _
                                 sngHigh, sngLow, sngClose, sngVol, sngOpenInt, bAll)
                         Case 6, 63
                             bAll = False
-                            GetRecordField6(oReader, lCtr, dteStartRec, sngOpen, _
+                            GetRecordField6(oReader, lTotalNumRec - lCtr - 1, dteStartRec, sngOpen, _
                                 sngHigh, sngLow, sngClose, sngVol, bAll)
                         Case 5, 31
                             bAll = False
-                            GetRecordField5(oReader, lCtr, dteStartRec, sngHigh, _
+                            GetRecordField5(oReader, lTotalNumRec - lCtr - 1, dteStartRec, sngHigh, _
                                 sngLow, sngClose, sngVol, bAll)
 
                         Case Else
@@ -3560,7 +3568,7 @@ Public Class CLSMetaStock
                         ' Fix Error-prone n Recs in MS Data File bug.
                         ' If lCtr > REC where split starts, then it is currently adjusted.
                         ' else adjust it.  Need to compare lCtr with REC where split starts.
-                        If (lCtr < (GetRecordIndexByDate(oReader, nNumField, dteSplit, Nothing) + 1)) Then
+                        If (lCtr < (lSplitRec + 1)) Then
                             ' In theory, we should be able to use the date of
                             ' dteStartRec in the GetRecordIndexByDate routine.  HOWEVER, we'll get lost in
                             ' the rounding errors.  Therefore, we need to use the date of the split.
@@ -3588,13 +3596,13 @@ Public Class CLSMetaStock
                 WriteDataHeader(oWriter, nNumField, lTotalNumRec)
                 ' Update specific master file.
                 If bXmaster Then
-                    WriteSingleXMasterRecord(oWriter, nIndex)
+                    WriteSingleXMasterRecord(nIndex)
                 Else
-                    WriteSingleMasterRecord(oWriter, nIndex)
+                    WriteSingleMasterRecord(nIndex)
                 End If
-
-                oReader.Close()
             End If
+
+            oReader.Close()
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try

@@ -106,4 +106,41 @@ Public Class VendorFileTests
         Assert.Equal({2500.0F, 70000}, afV)
     End Sub
 
+    ''' <summary>
+    ''' A bar saved with bAppend after the last bar of a MetaStock file lands right behind it, and
+    ''' the header counts it: the file then reads back as the three bars, no blank one between.
+    ''' </summary>
+    <Fact>
+    Public Sub ABarAppendedToAMetaStockFileFollowsTheLastOne()
+        Dim sDir As String = ProgramFolder.NewDataFolder()
+        Using oMaster As New BinaryWriter(File.Create(Path.Combine(sDir, "master")))
+            oMaster.Write(1S) : oMaster.Write(1S) : oMaster.Write(New Byte(48) {})
+            oMaster.Write({CByte(1), CByte(0), CByte(0), CByte(28), CByte(7), CByte(0), CByte(0)})
+            oMaster.Write(Text("TEST CORP", 16)) : oMaster.Write({CByte(0), CByte(0)})
+            oMaster.Write(MsDate(#2/1/2024#)) : oMaster.Write(MsDate(#2/2/2024#))
+            oMaster.Write(Text("D", 1)) : oMaster.Write({CByte(0), CByte(0)})
+            oMaster.Write(Text("TEST", 14)) : oMaster.Write({CByte(0), CByte(0), CByte(0)})
+        End Using
+        Using oData As New BinaryWriter(File.Create(Path.Combine(sDir, "F1.dat")))
+            oData.Write(0S) : oData.Write(3S) : oData.Write(New Byte(23) {})
+            For Each dDate As Date In {#2/1/2024#, #2/2/2024#}
+                oData.Write(MsDate(dDate))
+                For Each fValue As Single In {10.0F, 12, 9, 11, 1000, 5}
+                    oData.Write(Mbf(fValue))
+                Next
+            Next
+        End Using
+
+        Dim oSave As INSLoadSave = New CLSMetaStock
+        Assert.Equal(1, oSave.SaveData("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, "TEST CORP", sDir, enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1, True, 1,
+                                       {#2/5/2024#}, {11.0F}, {13.0F}, {10.5F}, {12.5F}, {2000.0F}, {6.0F}, 0, #2/5/2024#))
+
+        Dim oLoadSave As INSLoadSave = New CLSMetaStock
+        Dim adDate() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single
+        Assert.Equal(3, oLoadSave.LoadData("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, sDir, enuProfileMode.enuRT, 0, Now, enuPeriodicity.enuPeriodDaily, 1,
+                                           adDate, afO, afH, afL, afC, afV, afOI, Nothing, Nothing))
+        Assert.Equal({#2/1/2024#, #2/2/2024#, #2/5/2024#}, adDate)
+        Assert.Equal({11.0F, 11, 12.5F}, afC)
+    End Sub
+
 End Class
