@@ -318,6 +318,8 @@ Imports VelnoMex
             Next
             nStep = 16
         Catch ex As Exception
+            ' Only the rows filled before the error are reported.
+            lNumSymbols = lIndex
             Log("CLSTC2000.INSLoadSave_GetSymbols, Step=" & nStep & "; " & sTranslatedDateChanged & sChartDate & ", Err=" & Err.Description)
             LogError(ex, Err.Number, Err.Description, True)
         End Try
@@ -611,6 +613,7 @@ Imports VelnoMex
         If lOffset > 0 Then
             ' Asks again, this time for lOffset more bars than the first fetch returned.
             Call CLSTC2000Wrapper.GetPrices(lWordenNumber, avListOpenPrix, avListHighPrix, avListLowPrix, avListClosePrix, alVol, avDates, lNumRec + lOffset, moStocks)
+            If Not avDates Is Nothing Then lNumRec = UBound(avDates)
         End If
 
         ' The arrays get lNumRec + 1 slots so that indexes 1 to lNumRec line up with the vendor
@@ -643,10 +646,11 @@ Imports VelnoMex
 
         Exit Sub
 ' Any error drops both vendor objects and clears mbInitialized, so the next Initialize call
-' creates them again. The error is cleared, not passed on, and the caller gets whatever arrays
-' were set before it.
+' creates them again. The error is cleared, not passed on, and the volume array is dropped so
+' the caller sees no bars.
 ErrHandler:
         Log("Error in TC2000 stocks object. Please contact Worden Brothers for an update! Symbol: " & sSymbol & "; IndexNumber " & lWordenNumber & "; Err " & Err.Number & " " & Err.Description)
+        alVolume = Nothing
         mbInitialized = False
         moStocks = Nothing
         moFunds = Nothing
@@ -684,6 +688,7 @@ ErrHandler:
         lOffset = DateDiff(DateInterval.Day, dMarketDate, lDate) * (5 / 7)
         If lOffset > 0 Then
             Call CLSTC2000Wrapper.GetPrices(lWordenNumber, avListOpenPrix, avListHighPrix, avListLowPrix, avListClosePrix, alVol, avDates, lNumRec + lOffset, moFunds)
+            If Not avDates Is Nothing Then lNumRec = UBound(avDates)
         End If
 
         ReDim afOpen(lNumRec)
@@ -715,6 +720,7 @@ ErrHandler:
 ' error is not passed on.
 ErrHandler:
         Log("Error in TC2000 funds object. Please contact Worden Brothers for an update! Symbol: " & sSymbol & "; IndexNumber " & lWordenNumber & "; Err " & Err.Number & " " & Err.Description)
+        alVolume = Nothing
         mbInitialized = False
         moStocks = Nothing
         moFunds = Nothing
