@@ -240,6 +240,20 @@ Public Class frmFileImportData
         ' blocks OK in ValidateData.
         mbValidData = True
 
+        If goProfile Is Nothing Then
+            Select Case nType
+                Case enuSymbolType.enuSymbolTypeStock
+                    cmbSymbolType.SelectedIndex = 0
+                Case enuSymbolType.enuSymbolTypeIndex
+                    cmbSymbolType.SelectedIndex = 1
+                Case enuSymbolType.enuSymbolTypeFund
+                    cmbSymbolType.SelectedIndex = 2
+                Case Else
+                    cmbSymbolType.SelectedIndex = -1
+            End Select
+            Exit Sub
+        End If
+
         Select Case goProfile.ProfileType
             Case enuProfileType.enuStocks
                 If nType = enuSymbolType.enuSymbolTypeStock Then
@@ -312,10 +326,10 @@ Public Class frmFileImportData
             Return False
         Else
             Try
-                ' IsNumeric accepts values like "1.5" or "1e3", which Integer.Parse then rejects
-                ' with FormatException. Values over 2147483647 raise OverflowException. Zero and
+                ' IsNumeric accepts values like "1.5" or "1e3", which Short.Parse then rejects
+                ' with FormatException. Values over 32767 raise OverflowException. Zero and
                 ' negatives fail the < 1 test.
-                If IsNumeric(txtCompression.Text) = False OrElse Integer.Parse(txtCompression.Text) < 1 Then
+                If IsNumeric(txtCompression.Text) = False OrElse Short.Parse(txtCompression.Text) < 1 Then
                     MsgBox(TL("Please enter an integer for compression"), MsgBoxStyle.Exclamation, TL("Enter Valid Compression"))
                     txtCompression.Text = ""
                     Return False
