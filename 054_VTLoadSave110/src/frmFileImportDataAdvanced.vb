@@ -185,15 +185,16 @@ Public Class frmFileImportDataAdvanced
         Dim sNatStack As String = String.Empty
 
         Try
-            ' The form closes even when validation fails, and the button's DialogResult is OK
-            ' either way, so callers must rely on the flag GetValue returns.
+            ' The form stays open when validation fails so the input can be corrected; callers
+            ' rely on the flag GetValue returns.
             mbSaveSettings = False
 
             If ValidateData() Then
                 mbSaveSettings = True
+                Me.Close()
+            Else
+                Me.DialogResult = System.Windows.Forms.DialogResult.None
             End If
-
-            Me.Close()
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
 
