@@ -132,6 +132,9 @@ Namespace Global.System.Runtime.InteropServices
         Public Shared Function GetITypeInfoForType(ByVal t As Type) As IntPtr
             Return CType(Invoke("GetITypeInfoForType", {GetType(Type)}, t), IntPtr)
         End Function
+        Public Shared Function Release(ByVal pUnk As IntPtr) As Integer
+            Return CInt(Invoke("Release", {GetType(IntPtr)}, pUnk))
+        End Function
 
         Private Shared Function Invoke(ByVal sName As String, ByVal atArgs() As Type, ByVal ParamArray aoArgs() As Object) As Object
             Try

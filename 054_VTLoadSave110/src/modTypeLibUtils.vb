@@ -24,6 +24,7 @@ Public Module modTypeLibUtils
 
             ' Guid.ToString has no braces, but the registry key name needs them.
             oYek = oKey.OpenSubKey("CLSID\{" & tGUID.ToString & "}\ProgId")
+            If oYek Is Nothing Then Return False
             sProgID = CStr(oYek.GetValue("", ""))
 
             ' Success requires a non-empty default value under the ProgId subkey.
@@ -276,7 +277,8 @@ Public Module modTypeLibUtils
 
         iPosition = sOldVer.LastIndexOf("-"c)
 
-        Dim sOldVer_low As String = sOldVer.Substring(0, iPosition)
+        Dim sOldVer_low As String = sOldVer
+        If iPosition >= 0 Then sOldVer_low = sOldVer.Substring(0, iPosition)
         Dim sOldVer_hi As String = sOldVer.Substring(iPosition + 1, sOldVer.Length - iPosition - 1)
 
         ' A '*' in either bound accepts any version without parsing. Version cannot parse a
@@ -534,7 +536,7 @@ Public Module modTypeLibUtils
                         ' not touched and nCount is 0. nCount is a Short, so more than 32767
                         ' matches overflow it.
                         ReDim Preserve asProgIDs(nCount)
-                        asProgIDs(nCount) = ty.Namespace & "." & ty.Name
+                        asProgIDs(nCount) = ty.FullName
                         nCount += 1S
                     End If
                 Next ty
@@ -603,6 +605,7 @@ Public Module modTypeLibUtils
         End If
 
         oTLITypeInfo = CType(System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(hTypeInfo), UCOMITypeInfo)
+        System.Runtime.InteropServices.Marshal.Release(hTypeInfo)
         oTLITypeInfo.GetTypeAttr(hTypeAttr)
         tTypeAttr = CType(System.Runtime.InteropServices.Marshal.PtrToStructure(hTypeAttr, GetType(System.Runtime.InteropServices.ComTypes.TYPEATTR)), System.Runtime.InteropServices.ComTypes.TYPEATTR)
 
