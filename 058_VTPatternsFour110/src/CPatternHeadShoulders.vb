@@ -322,6 +322,9 @@ Public Class CPatternHeadShoulders
 
                     tResult = New TypePatternResult
                     tResult.nDirection = .nDirection
+                    tResult.dStartDate = .dStartDate
+                    tResult.dEndDate = .dEndDate
+                    tResult.sPatternKey = MakePatternKey(.nTerm, .sPatternCode, .sSlopeCode, .sTimeCode)
 
                     'Plot will ALWAYS plot separate bars
                     PlotSpecificPattern(oDP, oIndicatorLib, oPlot, tResult, .nStartRec, .nEndRec)
