@@ -396,10 +396,15 @@ Public Class CPatternTopBottom
             For nBar = 0 To tData.Length - 1
 
                 With tData(nBar)
-                    ' Only the direction is carried over. Every other field of tResult keeps its
-                    ' default value, and the bar range is passed separately.
+                    ' The dates, direction, description and key are rebuilt from the pattern data.
+                    ' Every other field of tResult keeps its default value, and the bar range is
+                    ' passed separately.
                     tResult = Nothing
                     tResult.nDirection = .nDirection
+                    tResult.dStartDate = .dStartDate
+                    tResult.dEndDate = .dEndDate
+                    tResult.sDescription = PatternDescriptionFromCode(.sPatternCode)
+                    tResult.sPatternKey = MakePatternKey(.nTerm, .sPatternCode, .sSlopeCode, .sTimeCode)
 
                     PlotSpecificPattern(oDP, oIndicatorLib, oPlot, tResult, .nStartRec, .nEndRec)
 
@@ -535,8 +540,8 @@ Public Class CPatternTopBottom
                         afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(0), afFiltered(0)))
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
                         If tResult.sDescription = DOUBLE_BOTTOM OrElse tResult.sDescription = DOUBLE_TOP Then
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(nFirstDataPoint), nPivotCount(nFirstDataPoint)))
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(nFirstDataPoint), afPivotData(nFirstDataPoint)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1)))
                         Else
                             afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1))) 'second occurence in the array
                             afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1))) 'value for second pivot
@@ -553,9 +558,9 @@ Public Class CPatternTopBottom
                             oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
                             ' draw a segment to the last pivot of the triple bottom
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(nFirstDataPoint), nPivotCount(nFirstDataPoint)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(2), nPivotCount(2)))
                             afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = 1, nPivotCount(2), nPivotTime(2)))
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(nFirstDataPoint), afPivotData(nFirstDataPoint)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(2), afPivotData(2)))
                             afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = 1, afPivotData(2), afFiltered(2)))
                             oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
@@ -750,7 +755,7 @@ Public Class CPatternTopBottom
                 bIsBottom = ((nLastPivot = 1) And (Math.Abs(abPolarity(0) - fLowValue) < fWSense * afATR(nPivotCount(1))))
                 bIsBottom = bIsBottom And (Math.Abs(abPolarity(1) - fLowValue) < fWSense * afATR(nPivotCount(1))) And (Math.Abs(abPolarity(2) - fLowValue) < fWSense * afATR(nPivotCount(1)))
 
-                bIsBottom = (bIsBottom And CAnchor.bGoodLongAnchor(nPivotCount, abPolarity, nPivotTime, afPivotData, afLow(2) + fAnchor * (afPivotData(0) - abPolarity(1)), 100, 2, nTrippleBottomLow))
+                bIsBottom = (bIsBottom And CAnchor.bGoodLongAnchor(nPivotCount, abPolarity, nPivotTime, afPivotData, abPolarity(1) + fAnchor * (afPivotData(0) - abPolarity(1)), 100, 2, nTrippleBottomLow))
                 bIsBottom = bIsBottom And (Math.Abs(afPivotData(0) - afPivotData(1)) < fWSense * afATR(nPivotTime(0)))
                 bIsBottom = bIsBottom And CAnchor.bGoodPivotWidth(nPivotCount, nPivotTime, nLoopVar, nWidth, 3)
                 ' The middle pivot must sit near the centre of the outer two, as a fraction of
@@ -762,7 +767,7 @@ Public Class CPatternTopBottom
 
                 bIsTop = ((nLastPivot = -1) And (Math.Abs(afPivotData(0) - fHighValue) < fWSense * afATR(nPivotCount(1))))
                 bIsTop = bIsTop And (Math.Abs(afPivotData(1) - fHighValue) < fWSense * afATR(nPivotCount(1))) And (Math.Abs(afPivotData(2) - fHighValue) < fWSense * afATR(nPivotCount(1)))
-                bIsTop = bIsTop And CAnchor.bGoodShortAnchor(nPivotCount, abPolarity, nPivotTime, afPivotData, afHigh(2) - fAnchor * (afPivotData(1) - abPolarity(0)), 100, 2, nTrippleTopHigh)
+                bIsTop = bIsTop And CAnchor.bGoodShortAnchor(nPivotCount, abPolarity, nPivotTime, afPivotData, afPivotData(1) - fAnchor * (afPivotData(1) - abPolarity(0)), 100, 2, nTrippleTopHigh)
                 bIsTop = bIsTop And (Math.Abs(abPolarity(0) - abPolarity(1)) < fWSense * afATR(nPivotCount(0)))
                 bIsTop = bIsTop And CAnchor.bGoodPivotWidth(nPivotCount, nPivotTime, nLoopVar, nWidth, 3)
                 bIsTop = bIsTop And (Math.Abs((nPivotTime(1) - (nPivotTime(0) + nPivotTime(2)) / 2) / (nPivotTime(0) - nPivotTime(2))) < (fCenterSym / 100))

@@ -187,4 +187,46 @@ Public Class PatternTests
         Assert.Equal("M-SCA-4-4", atResults(0).sPatternKey)
     End Sub
 
+    ''' <summary>
+    ''' Closes stand at 90, swing twice to 105 and back, climb to 130 (bar 35) and fall 2.5 a bar to
+    ''' 50 (bar 67); twice they rise to 62 in three bars and sink back to 50 in nine (bars 79 and
+    ''' 91), and then climb through 62 (bar 95). Bars open at the close before and reach half a
+    ''' point past both. With a pivot sense of 1.5 ATRs the three lows of 49.5, twelve bars apart,
+    ''' lie under highs of 62.5, and the top of 130.5 before them anchors the pattern: it stands
+    ''' over 49.5 + 5 x 13. The triple detector alone (a double bottom ends there too) finds a
+    ''' triple bottom, confirmed at bar 95.
+    ''' </summary>
+    <Fact>
+    Public Sub TripleBottomIsAnchoredOnTheFallBeforeIt()
+        Dim afClose As New List(Of Single)(Enumerable.Repeat(90.0F, 16))
+        For k As Integer = 1 To 2
+            afClose.AddRange({95, 100, 105, 100, 95, 90})
+        Next
+        For k As Integer = 1 To 8
+            afClose.Add(90 + 5 * k)
+        Next
+        For k As Integer = 1 To 32
+            afClose.Add(130 - 2.5F * k)
+        Next
+        For k As Integer = 1 To 2
+            afClose.AddRange({54, 58, 62, 61, 60, 59, 58, 57, 56, 54, 52, 50})
+        Next
+        afClose.AddRange({54, 58, 62, 66, 70})
+        Dim afOHLC As New List(Of Single)
+        For k As Integer = 0 To afClose.Count - 1
+            Dim fOpen As Single = afClose(Math.Max(k - 1, 0))
+            afOHLC.AddRange({fOpen, Math.Max(fOpen, afClose(k)) + 0.5F, Math.Min(fOpen, afClose(k)) - 0.5F, afClose(k)})
+        Next
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+
+        Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternTopBottom")
+        CType(oPattern, VTPatternsFour110.CPatternTopBottom).TopBottomType = VTPatternsFour110.CPatternTopBottom.enuTopBottomType.enuTriple
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, New VTIndi110.CIndicatorLib, Nothing, 0, oDP.NumRec - 1)
+
+        Dim tTriple As CPatternBase.TypePatternResult = Assert.Single(atResults, Function(r) r.sPatternKey.StartsWith("M-TB-"))
+        Assert.Equal(New Date(2020, 1, 1).AddDays(95), tTriple.dEndDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuLong, tTriple.nDirection)
+        Assert.Equal("Triple Bottom", tTriple.sDescription)
+    End Sub
+
 End Class
