@@ -110,7 +110,7 @@ Public Class CSystemT3S2
         'Compute the system to find those bars which would cause it's signals
         'and deposit it's markers into the indicator library
 
-        For i = (lStartRec + mnPeriods - 1) To lEndRec
+        For i = System.Math.Max(lStartRec + mnPeriods - 1, 3) To lEndRec
             ' A signal needs RSI to fall on three bars in a row from below 60, and to cross under
             ' 10 on this bar.
             If nStdRSI(i) < nStdRSI(i - 1) _
@@ -161,13 +161,13 @@ Public Class CSystemT3S2
             'Compute RSI and average for each bar
             fSU = (fSU * (nPeriods - 1) + fCU) / nPeriods
             fSD = (fSD * (nPeriods - 1) + fCD) / nPeriods
-            ' When the average loss is zero, the previous ratio is kept. Before any loss the ratio
-            ' is 0, which gives an RSI of 0.
+            ' When the average loss is zero and there are gains, the RSI is 100. With neither,
+            ' the previous ratio is kept.
             If fSD <> 0 Then
                 fRS = fSU / fSD
             End If
             ' For example, RS = 3 gives 100 - 100 / 4 = 75.
-            afStdRSI(lRec) = 100 - 100 / (1 + fRS)
+            afStdRSI(lRec) = CSng(IIf(fSD = 0 AndAlso fSU <> 0, 100, 100 - 100 / (1 + fRS)))
 
         Next lRec
 
