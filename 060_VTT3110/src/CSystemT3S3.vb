@@ -183,12 +183,16 @@ Public Class CSystemT3S3
             'Compute RSI and average for each bar
             fSU = (fSU * (nPeriods - 1) + fCU) / nPeriods
             fSD = (fSD * (nPeriods - 1) + fCD) / nPeriods
-            ' When the average loss is zero, the previous ratio is kept, so the RSI is 0 until the
-            ' first loss.
+            ' When the average loss is zero and there are gains, the RSI is 100. With neither,
+            ' the previous ratio is kept.
             If fSD <> 0 Then
                 fRS = fSU / fSD
+                afStdRSI(lRec) = 100 - 100 / (1 + fRS)
+            ElseIf fSU <> 0 Then
+                afStdRSI(lRec) = 100
+            Else
+                afStdRSI(lRec) = 100 - 100 / (1 + fRS)
             End If
-            afStdRSI(lRec) = 100 - 100 / (1 + fRS)
 
         Next lRec
 
