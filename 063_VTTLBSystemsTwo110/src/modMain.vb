@@ -15,7 +15,7 @@ Module modMain
     Friend Const CPatternCandleClassId As String = "65E17E68-BEBC-4917-A1B5-897964683CC9"
     Friend Const CPatternCandleInterfaceId As String = "F5527A7C-F01D-451A-ADC7-770F8B83B0EB"
     Friend Const CPatternFibonacciClassId As String = "EA41A142-EB7D-458C-8D3D-2603E2391055"
-    Friend Const CPatternFibonacciInterfaceId As String = "{EEADDE29-06D7-43B8-9FF9-B65708527FBB"
+    Friend Const CPatternFibonacciInterfaceId As String = "EEADDE29-06D7-43B8-9FF9-B65708527FBB"
     Friend Const CPatternGapClassId As String = "2E193D9B-C124-4E98-AE3B-01AABFBFE980"
     Friend Const CPatternGapInterfaceId As String = "6327109D-B29B-4418-98A9-4F24CC237F74"
     Friend Const CPatternSaucerClassId As String = "7D8BD574-2286-4AF0-89C2-AC3913C0BB29"
