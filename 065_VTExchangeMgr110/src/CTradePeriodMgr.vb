@@ -286,9 +286,11 @@ Partial Public Class CTradePeriodMgr
                     oDBInstall = oEngine.OpenDatabase(sInstallDb)
                     bConverted = VelnoMex.modDBUtils.GetContentNumber(oDBInstall) > VelnoMex.modDBUtils.GetContentNumber(db)
                     oDBInstall.Close()
+                    oDBInstall = Nothing
                 End If
 
                 db.Close()
+                db = Nothing
 
                 goProcess.ProcessMajor = ""
 
@@ -305,6 +307,8 @@ Partial Public Class CTradePeriodMgr
                     System.Windows.Forms.Application.Exit()
                 End If
                 LogError(exDB, Err.Number, Err.Description, False)
+                If Not oDBInstall Is Nothing Then oDBInstall.Close()
+                If Not db Is Nothing Then db.Close()
             End Try
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -401,9 +405,7 @@ Partial Public Class CTradePeriodMgr
 
             'See if TradePeriodPC exists. If is does, return reference
             sKeyPC = KeyPC(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, nBasePeriodicity, nBaseCompression, nTimeZone, nOffset, nOffsetPeriodicity, bIgnoreHolidays)
-            ' FreeReference rebuilds this key from the object's own properties to remove it.
-            ' Those properties must therefore reproduce the arguments used here, or the entry
-            ' is never removed.
+            ' FreeReference removes the entry by locating this object in the cache.
             If mcolTradePeriodsPC.ContainsKey(sKeyPC) Then
                 oTradePeriodPC = mcolTradePeriodsPC.Item(sKeyPC)
             Else
@@ -444,7 +446,13 @@ Partial Public Class CTradePeriodMgr
                     mcolTradePeriodsPC.Add(sKeyPC, oTradePeriodPC)
                 Else
                     Log("CTradePeriodMgr.GetReference: Trade period not found: " & sCountry & ", " & sExchange)
-                    oTradePeriodPC = CType(DefaultTP(nPeriodicity, nCompression), CTradePeriodPC)
+                    ' A counted object for the default exchange is returned, with the requested
+                    ' zone and settings.
+                    If mcolTradePeriods.Contains(Key(msDefCountry, msDefExchange)) Then
+                        Return GetReferenceEx(sSymbol, msDefCountry, msDefExchange, nPeriodicity, nCompression, _
+                            nBasePeriodicity, nBaseCompression, nTimeZone, nOffset, _
+                            nOffsetPeriodicity, bIgnoreHolidays, oNotify)
+                    End If
                 End If
             End If
 
@@ -464,18 +472,16 @@ Partial Public Class CTradePeriodMgr
     Public Sub FreeReference(ByVal oTradePeriodPC As ZenveLor.INSTradePeriodPC, ByVal oNotify As VelnoMex.ITradePeriodNotify) Implements VelnoMex.ITradePeriodMgr.FreeReference
         Dim sNativeStack As String = String.Empty
         Try
-            Dim oInternal As CTradePeriodPCBase, sKey As String
+            Dim oInternal As CTradePeriodPCBase, nIndex As Integer
 
             oInternal = oTradePeriodPC
             oInternal.FreeReference(oNotify)
 
             If oInternal.ReferenceCount < 1 Then
-                sKey = KeyPC(oTradePeriodPC.Symbol, oTradePeriodPC.Country, oTradePeriodPC.Exchange, _
-                    oTradePeriodPC.Periodicity, oTradePeriodPC.Compression, _
-                    oTradePeriodPC.BasePeriodicity, oTradePeriodPC.BaseCompression, _
-                    oInternal.CalculatedTimeZone, oTradePeriodPC.Offset, _
-                    oInternal.OffsetPeriodicity, oInternal.IgnoreHolidays)
-                mcolTradePeriodsPC.Remove(sKey)
+                nIndex = mcolTradePeriodsPC.IndexOfValue(oInternal)
+                If nIndex >= 0 Then
+                    mcolTradePeriodsPC.RemoveAt(nIndex)
+                End If
                 oInternal.Destroy()
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -847,6 +853,7 @@ Partial Public Class CTradePeriodMgr
         ' contiguous, and sessions are added in start-time order.
         sSQL = sSQL & " ORDER BY ExchangeInfo.Country ASC, ExchangeInfo.Name ASC, Exchanges.[Start Time] ASC"
 
+        Try
         rs = gdbExchanges.GetDataReaderEx(sSQL)
         ' With no rows, the method returns before the default-exchange check, the holidays and
         ' the error box. On a full reload this leaves an empty list.
@@ -938,6 +945,7 @@ Partial Public Class CTradePeriodMgr
                         If nValidate = 0 Then
                             nValidate = 3 '0 sessions in TradingPeriods
                         End If
+                        bErrors = bErrors Or (nValidate <> 3)
                         'Fix the error by updating the number of sessions in TradingPeriods with the actual
                         bSessionsFixed = True
                         sSQL = String.Format("SELECT Count(Name) FROM [Exchanges] WHERE [Country] = '{0}' AND [Name]='{1}'", _
@@ -1132,6 +1140,10 @@ Partial Public Class CTradePeriodMgr
                    "Check the application logfile for specific information.", MsgBoxStyle.Critical, "Exchange Manager")
         End If
 
+        Finally
+            If Not rs Is Nothing AndAlso Not rs.IsClosed Then rs.Close()
+            If Not rs1 Is Nothing AndAlso Not rs1.IsClosed Then rs1.Close()
+        End Try
     End Sub
 
     ''' ----------------------------------------------------------------------------
@@ -1176,15 +1188,18 @@ Partial Public Class CTradePeriodMgr
     Private Sub Refresh()
         Dim oTPPC As CTradePeriodPCBase
         Dim sKey As String
+        Dim colKeys As New Dictionary(Of CTradePeriodPCBase, String)
 
+        ' Terminate clears an object's trade period, so its country and exchange are read first.
         For Each oTPPC In mcolTradePeriodsPC.Values
+            colKeys.Add(oTPPC, Key(oTPPC.Country, oTPPC.Exchange))
             oTPPC.Terminate()
         Next
 
         LoadTradingPeriods(String.Empty, String.Empty)
 
         For Each oTPPC In mcolTradePeriodsPC.Values
-            sKey = Key(oTPPC.Country, oTPPC.Exchange)
+            sKey = colKeys(oTPPC)
             If mcolTradePeriods.Contains(sKey) Then
                 oTPPC.Refresh(mcolTradePeriods.Item(sKey))
             End If
@@ -1237,6 +1252,7 @@ Partial Public Class CTradePeriodMgr
             Else
                 DoExchangeSelect = False
             End If
+            oForm.Dispose()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -1354,7 +1370,7 @@ Partial Public Class CTradePeriodMgr
         End If
 
         ' Rows without a TimeZoneId get one from the old hour offset in [Time Zone], with a
-        ' NULL offset read as -5. One UPDATE covers every row sharing that offset. An offset
+        ' NULL offset read as -5. One UPDATE covers every such row sharing that offset. An offset
         ' outside -12..13 maps to NotDefined, so such rows stay candidates on the next run.
         sSQL = "SELECT * FROM [ExchangeInfo] WHERE TimeZoneId IS NULL OR " & _
                "[TimeZoneId]=" & enuNSTimeZone.enuTZInvalid
@@ -1363,8 +1379,9 @@ Partial Public Class CTradePeriodMgr
             nPosTimeZone = rs.GetOrdinal("Time Zone")
             Do While rs.Read
                 nTimeZone = modDBUtils.Int16ScreenForNull(rs, nPosTimeZone, CShort(-5))
-                sSQL = String.Format("UPDATE [ExchangeInfo] SET [TimeZoneId] = {0} WHERE [Time Zone]={1}", _
-                    CInt(DefaultTimeZoneId(nTimeZone)), CInt(nTimeZone))
+                sSQL = String.Format("UPDATE [ExchangeInfo] SET [TimeZoneId] = {0} WHERE ([TimeZoneId] IS NULL OR [TimeZoneId]={1}) AND {2}", _
+                    CInt(DefaultTimeZoneId(nTimeZone)), CInt(enuNSTimeZone.enuTZInvalid), _
+                    IIf(rs.IsDBNull(nPosTimeZone), "[Time Zone] IS NULL", "[Time Zone]=" & CInt(nTimeZone)))
                 gdbExchanges.ExecuteNonQuery(sSQL)
             Loop
         Finally
@@ -1536,7 +1553,7 @@ Partial Public Class CTradePeriodMgr
                     oDB = New VelnoMex.CADOConnection
                     oDB.Open(VelnoMex.CADOConnection.FormatDSNJET(goGlobals.SymbolDir & "\" & "ExchangeInfo.otd"))
                     Try
-                        sSQL = "SELECT DISTINCT [Country] FROM [ExchangeInfo] ORDER BY [IndexOfTradeSession] ASC"
+                        sSQL = "SELECT [Country] FROM [ExchangeInfo] ORDER BY [IndexOfTradeSession] ASC"
                         rs = oDB.GetDataReaderEx(sSQL)
                         Try
                             While rs.Read

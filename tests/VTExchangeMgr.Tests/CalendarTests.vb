@@ -67,6 +67,54 @@ Public Class CalendarTests
     End Sub
 
     ''' <summary>
+    ''' An exchange the database doesn't hold gets the default exchange's calendar in the time zone
+    ''' asked for, and releasing it leaves whole the calendar the manager's date helpers use.
+    ''' </summary>
+    <Fact>
+    Public Sub UnknownExchangesGetTheirOwnCalendarInTheZoneAskedFor()
+        Dim oMgr As CTradePeriodMgr = NewManager()
+        Dim dEastern As Date = oMgr.GetReference("", "US", "NASDAQ", enuPeriodicity.enuPeriodDaily, 1, enuNSTimeZone.enuTZEastern).MakeTradeDate(#7/4/2024 15:00#)
+        Assert.NotEqual(#7/3/2024 13:30#, dEastern)
+        Assert.Equal(#7/3/2024 13:30#, oMgr.MakeTradeDate("US", "NASDAQ", #7/4/2024 15:00#, enuPeriodicity.enuPeriodDaily, 1))
+        Dim oTP As INSTradePeriodPC = oMgr.GetReference("", "US", "NOSUCH", enuPeriodicity.enuPeriodDaily, 1, enuNSTimeZone.enuTZEastern)
+        Assert.Equal(dEastern, oTP.MakeTradeDate(#7/4/2024 15:00#))
+        oMgr.FreeReference(oTP, Nothing)
+        Assert.Equal(#7/3/2024 13:30#, oMgr.MakeTradeDate("US", "NASDAQ", #7/4/2024 15:00#, enuPeriodicity.enuPeriodDaily, 1))
+    End Sub
+
+    ''' <summary>
+    ''' A sub-exchange's calendar released by its last holder goes, and the next caller gets a new one.
+    ''' </summary>
+    <Fact>
+    Public Sub ReleasedSubExchangeCalendarsAreMadeAnew()
+        Dim oMgr As CTradePeriodMgr = NewManager()
+        Dim oFirst As INSTradePeriodPC = oMgr.GetReference("", "US", "NYSE-ARCA", enuPeriodicity.enuPeriodDaily, 1)
+        oMgr.FreeReference(oFirst, Nothing)
+        Dim oNext As INSTradePeriodPC = oMgr.GetReference("", "US", "NYSE-ARCA", enuPeriodicity.enuPeriodDaily, 1)
+        Assert.NotSame(oFirst, oNext)
+        Assert.Equal(#7/3/2024 13:30#, oNext.MakeTradeDate(#7/4/2024 15:00#))
+    End Sub
+
+    ''' <summary>
+    ''' Switching the time zone mode reloads the exchanges; calendars held meanwhile go on.
+    ''' </summary>
+    <Fact>
+    Public Sub CalendarsHeldGoOnWhenTheZoneModeChanges()
+        Dim oMgr As CTradePeriodMgr = NewManager()
+        Dim oTP As INSTradePeriodPC = oMgr.GetReference("", "US", "NYSE", enuPeriodicity.enuPeriodDaily, 1)
+        oMgr.UseExchangeTimeZone = Not oMgr.UseExchangeTimeZone
+        Assert.Equal(#7/3/2024 13:30#, oTP.MakeTradeDate(#7/4/2024 15:00#))
+    End Sub
+
+    ''' <summary>A year holds 12 monthly and 4 quarterly bars.</summary>
+    <Fact>
+    Public Sub MonthlyAndQuarterlyBarsAreCountedPerYear()
+        Dim oMgr As CTradePeriodMgr = NewManager()
+        Assert.Equal(12, oMgr.GetReference("", "US", "NYSE", enuPeriodicity.enuPeriodMonthly, 1).NumBarsPerYear)
+        Assert.Equal(4, oMgr.GetReference("", "US", "NYSE", enuPeriodicity.enuPeriodQuarterly, 1).NumBarsPerYear)
+    End Sub
+
+    ''' <summary>
     ''' Callers of one calendar share it, and its clients hear when Reset makes it again; once the
     ''' last reference goes, a new one is made.
     ''' </summary>

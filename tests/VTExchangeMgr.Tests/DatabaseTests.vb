@@ -90,6 +90,28 @@ Public Class DatabaseTests
     End Sub
 
     ''' <summary>
+    ''' The start's repair gives only the exchanges without a time zone id one: a zone chosen for
+    ''' another exchange of the same hour offset (NYSE: Indiana, -5) stays, and an exchange without
+    ''' an offset gets the one of -5 (Eastern).
+    ''' </summary>
+    <Fact>
+    Public Sub StartKeepsTheTimeZonesChosen()
+        Dim sDB As String = Path.Combine(NewFolder(), "Database", "ExchangeInfo.otd")
+        Dim oDB As DAO.Database = New DAO.DBEngine().OpenDatabase(sDB)
+        oDB.Execute("UPDATE ExchangeInfo SET TimeZoneId = 14 WHERE Name = 'NYSE'")
+        oDB.Execute("UPDATE ExchangeInfo SET TimeZoneId = Null WHERE Name = 'NASDAQ'")
+        oDB.Execute("UPDATE ExchangeInfo SET TimeZoneId = Null, [Time Zone] = Null WHERE Name = 'AMEX'")
+        oDB.Close()
+
+        OpenManager()
+
+        oDB = New DAO.DBEngine().OpenDatabase(sDB)
+        Assert.Empty(Rows(oDB, "SELECT Name FROM ExchangeInfo WHERE TimeZoneId IS NULL"))
+        Assert.Equal({"AMEX|12", "NASDAQ|12", "NYSE|14"}, Rows(oDB, "SELECT Name, TimeZoneId FROM ExchangeInfo ORDER BY Name"))
+        oDB.Close()
+    End Sub
+
+    ''' <summary>
     ''' An exchange whose sessions overlap is left out (the user is told), so its symbols get the
     ''' default exchange's calendar; its session count is set to the rows it has.
     ''' </summary>
