@@ -77,13 +77,13 @@ Friend Class CTradePeriodPC
 
     Friend Overrides ReadOnly Property Country() As String
         Get
-            Country = Country
+            Country = moTradePeriod.Country
         End Get
     End Property
 
     Friend Overrides ReadOnly Property Exchange() As String
         Get
-            Exchange = Exchange
+            Exchange = moTradePeriod.Exchange
         End Get
     End Property
 
@@ -343,6 +343,7 @@ Friend Class CTradePeriodPC
 
     Friend Overrides Sub Refresh(ByVal oTradePeriod As CTradePeriod)
         moTradePeriod = oTradePeriod
+        mbTBOInitialized = False
         Initialize(moTradePeriod, mnPeriodicity, mnCompression, mnBasePeriodicity, mnBaseCompression)
     End Sub
 
@@ -626,8 +627,8 @@ Friend Class CTradePeriodPC
         Else
             lSearchLimit = BinarySearchDate(madDate, mlCount, dNewDate)
         End If
-        ' A match on the first array element is rejected along with no match.
-        If lSearchLimit <= 0 Then
+        ' No match is rejected.
+        If lSearchLimit < 0 Then
             lTBO = -1
             dValidDate = Nothing
             Return False
@@ -1421,8 +1422,12 @@ Friend Class CTradePeriodPC
                 ' Example: a 390-minute first session at compression 5 gives 260 * 78 = 20280 bars
                 ' a year.
                 mlNumBarsPerYear = CInt(52 * 5 * (CDbl(Math.Abs(dEndTime.Ticks - dStartTime.Ticks)) / (mnCompression * DATE_MINUTE.Ticks)))
+            Case enuPeriodicity.enuPeriodMonthly
+                mlNumBarsPerYear = 12
+            Case enuPeriodicity.enuPeriodQuarterly
+                mlNumBarsPerYear = 4
             Case Else
-                ' Periodicities other than daily, weekly and intraday report 1.
+                ' Periodicities other than daily, weekly, monthly, quarterly and intraday report 1.
                 mlNumBarsPerYear = 1
         End Select
     End Sub
