@@ -98,7 +98,7 @@ Friend Class frmAddHoliday
                         dStartDateTime = Date.FromOADate(dStartDateTime.ToOADate + CDate(txtStartTime.Text).ToOADate)
                         ' This rebuilds from the date text because dStartDateTime already carries
                         ' the start time.
-                        dEndDateTime = Date.FromOADate(CDate(txtStartDate.Text).ToOADate + CDate(txtEndTime.Text).ToOADate)
+                        dEndDateTime = Date.FromOADate(CDate(txtStartDate.Text).Date.ToOADate + CDate(txtEndTime.Text).ToOADate)
                         pboPartial = True
                     Else
                         MsgBox("A valid time must be entered for a partial holiday to be saved.", vbOKOnly + vbCritical, "Invalid Date")
