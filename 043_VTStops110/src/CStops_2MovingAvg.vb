@@ -701,6 +701,9 @@ Public Class CStops_2MovingAvg
             If afMovShort Is Nothing Or afMovLong Is Nothing Then Exit Sub
 
             Dim bInTrade As Boolean = oSignals.GetNextTrade(0, lEstEntryRec, lEstExitRec, lExitRec, lEntryRec, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bInTrade And lEstEntryRec = 0 Then bInTrade = oSignals.GetNextTrade(lExitRec, lEstEntryRec, lEstExitRec, lExitRec, lEntryRec, fEntryValue, bLong)
 
             While bInTrade And lEstEntryRec > 0
 

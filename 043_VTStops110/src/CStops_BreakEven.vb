@@ -355,9 +355,10 @@ Public Class CStops_BreakEven
             End If
 
 
-            ' A start bar of 0 ends the loop, because the previous-bar entry options would read
-            ' bar -1.
             bIsTradeActive = oSignals.GetNextTrade(0, nStartRec, nEndPlot, nNextEntryRec, nNextExitRec, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bIsTradeActive And nStartRec = 0 Then bIsTradeActive = oSignals.GetNextTrade(nNextEntryRec, nStartRec, nEndPlot, nNextEntryRec, nNextExitRec, fEntryValue, bLong)
             Do While bIsTradeActive = True And nStartRec > 0
 
                 If mafParamValue(3) > 0 Then

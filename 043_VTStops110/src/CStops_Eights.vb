@@ -356,6 +356,9 @@ Public Class CStops_Eights
 
             ' Trades are walked from record 0; each later search starts at lNextRec.
             bTradeFound = oSignals.GetNextTrade(0, lEntry, lExit, lNextRec, lSignalNo, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bTradeFound And lEntry = 0 Then bTradeFound = oSignals.GetNextTrade(lNextRec, lEntry, lExit, lNextRec, lSignalNo, fEntryValue, bLong)
 
             Do While bTradeFound And (lEntry > 0)
                 bFlatAfter = False

@@ -303,6 +303,9 @@ Public Class CStops_FixedLoss : Inherits CStopBase
             ' after every GetNextTrade call. If both flags are set, below wins because it is
             ' applied last.
             bHasData = oSignals.GetNextTrade(0, lEntryRec, lEndRec, lStartBar, lTradeNum, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bHasData And lEntryRec = 0 Then bHasData = oSignals.GetNextTrade(lStartBar, lEntryRec, lEndRec, lStartBar, lTradeNum, fEntryValue, bLong)
 
             ' If always plot above close for all trades, use the condition below.
             ' In this case, we don't care if the trade was long or short.
@@ -314,8 +317,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
                 bLong = True
             End If
 
-            ' The loop ends when there are no more trades or when an entry falls on bar 0, which
-            ' has no prior bar for the ATR.
+            ' The loop ends when there are no more trades.
             Do While bHasData And lEntryRec > 0
 
                 ' A trade lasting longer than parameter 2 bars is drawn only up to that many bars

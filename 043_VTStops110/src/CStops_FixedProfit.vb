@@ -326,8 +326,11 @@ Public Class CStops_FixedProfit
             End If
 
             bSignalFound = oSignals.GetNextTrade(0, nEntryBar, nExitBar, nNextExit, nNextEntry, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bSignalFound And nEntryBar = 0 Then bSignalFound = oSignals.GetNextTrade(nNextExit, nEntryBar, nExitBar, nNextExit, nNextEntry, fEntryValue, bLong)
             ' A trade running more than parameter 2 bars past entry is drawn only that far, as
-            ' CalculateExit scans it. Plotting ends at an entry bar of 0.
+            ' CalculateExit scans it.
             While bSignalFound And nEntryBar > 0
                 If (mafParamValue(2) > 0) Then
                     If nExitBar > nEntryBar + mafParamValue(2) Then

@@ -376,6 +376,9 @@ Public Class CStops_MovingAvg
 
             'Get first entry
             bExitVal = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bExitVal And lEntryRec = 0 Then bExitVal = oSignals.GetNextTrade(lNextStart, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
 
             Do While (bExitVal And lEntryRec > 0)
 
@@ -452,7 +455,7 @@ Public Class CStops_MovingAvg
                     PlotPolyLine(lLastActive, lExitRec, afCurrentStop, 2, aafFigX, aafFigY, alFigPts, anFigPtr, lExitIndex)
                 End If
 
-                bExitVal = oSignals.GetNextTrade(lExitIndex, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
+                bExitVal = oSignals.GetNextTrade(lNextStart, lEntryRec, lExitRec, lNextStart, lEndRec, fEntryValue, bLong)
 
             Loop
 

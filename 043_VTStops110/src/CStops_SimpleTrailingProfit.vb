@@ -409,6 +409,9 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
 
             ' Trade 0 starts the search. Later calls pass the last exit ID to continue after it.
             bTradeSignal = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lExitID, lLastExitRec, lEntryPrice, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bTradeSignal And lEntryRec = 0 Then bTradeSignal = oSignals.GetNextTrade(lExitID, lEntryRec, lExitRec, lExitID, lLastExitRec, lEntryPrice, bLong)
 
             If bAlwaysAbove Then bLong = False
             If bAlwaysBelow Then bLong = True

@@ -280,7 +280,7 @@ Public Class CStops_TrailingPivotPoint
             tExitInfo.fCurrentLossLevel = tExitInfo.fNextLossLevel
             If nReversal(nCurrentExit) > nReversal(lEntryRec) Then
                ' We have a valid ZZ
-               If (afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
+               If (tExitInfo.fCurrentLossLevel > 0 AndAlso afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
                   tExitInfo.nExitBar = nCurrentExit
                   tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                   Exit Sub
@@ -291,7 +291,7 @@ Public Class CStops_TrailingPivotPoint
                   fRawStopLevel = (GetPrice(oDP, nReversal(nCurrentExit), False) + fStop)
 
                   ' The short stop only ratchets downward; an equal level is accepted.
-                  If (fRawStopLevel <= tExitInfo.fCurrentLossLevel) Then
+                  If (fRawStopLevel <= tExitInfo.fCurrentLossLevel OrElse tExitInfo.fCurrentLossLevel = 0) Then
                      'a higher pivot high always has a lower stop.
                      tExitInfo.fNextLossLevel = RoundLevel(fRawStopLevel, oDP.TickSize)
                      nLastReversal = nReversal(nCurrentExit)
@@ -301,7 +301,7 @@ Public Class CStops_TrailingPivotPoint
 
             Else
 
-               If (afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
+               If (tExitInfo.fCurrentLossLevel > 0 AndAlso afBarStopHigh(nCurrentExit) >= tExitInfo.fCurrentLossLevel) Then
                   tExitInfo.nExitBar = nCurrentExit
                   tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                   Exit Sub
@@ -598,6 +598,9 @@ Public Class CStops_TrailingPivotPoint
          modStops.PlotPriceZigZag(oDP, oIndicators, oPlot, mnTerm, 0&, 0, oDP.NumRec - 1, manLineColor(2), manLineStyle(2), manLineWidth(2))
 
          bTradeExists = oSignals.GetNextTrade(0, lEntryBar, lExitBar, lBar, lUnused, fEntryValue, bLong)
+         ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+         ' rather than ending the walk, since the stop reads the bar before entry.
+         If bTradeExists And lEntryBar = 0 Then bTradeExists = oSignals.GetNextTrade(lBar, lEntryBar, lExitBar, lBar, lUnused, fEntryValue, bLong)
          ' The bar before entry is read for some entry options, so only trades entering after bar
          ' 0 are drawn.
          Do While (bTradeExists And lEntryBar > 0)

@@ -259,7 +259,6 @@ Public Class CStops_ProfitPivotPoint
     Try
       ' Entry values and the pivot lookup read the bar before entry, so bar 0 cannot be handled.
       If lEntryRec <= 0 Then Exit Sub
-      If ParameterValue(1) <= 0 Then Exit Sub
       ' An ATR cushion needs a positive ATR period in parameter 1.
       If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
 
@@ -543,8 +542,10 @@ Public Class CStops_ProfitPivotPoint
       Dim nColorSelect As Integer
 
       bGotTrade = oSignals.GetNextTrade(0, nEntryBar, nExitBar, nTradeIndex, qty, fEntry, bLong)
+      ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+      ' rather than ending the walk, since the stop reads the bar before entry.
+      If bGotTrade And nEntryBar = 0 Then bGotTrade = oSignals.GetNextTrade(nTradeIndex, nEntryBar, nExitBar, nTradeIndex, qty, fEntry, bLong)
 
-      ' Trades entered on bar 0 end the loop, since the stop needs the bar before entry.
       Do While bGotTrade And nEntryBar > 0
         ' A trade lasting more than parameter 2 bars is drawn only up to that many bars after
         ' entry, as CalculateExit scans it.
