@@ -58,7 +58,6 @@ Public Class CBinaryData
     Public Declare Ansi Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Int64, ByRef src As Double, ByVal nLength As Integer) As Boolean
     Public Declare Ansi Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Single, ByRef src As Integer, ByVal nLength As Integer) As Boolean
     Public Declare Ansi Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByRef dst As Double, ByRef src As Int64, ByVal nLength As Integer) As Boolean
-    Public Declare Ansi Function MoveMemory Lib "KERNEL32.DLL" Alias "RtlMoveMemory" (ByVal dst As Integer, ByVal src As Integer, ByVal nLength As Integer) As Boolean
 
     Public Sub New()
         mnLength = LEN_HEADER
@@ -227,12 +226,6 @@ Public Class CBinaryData
         If nSize < 0 OrElse nOffset < 0 OrElse nOffset > mnBufferLength - nSize Then
             Throw New IndexOutOfRangeException()
         End If
-    End Sub
-
-    Private Shared Sub CopyBlock(ByVal pDst As IntPtr, ByVal pSrc As IntPtr, ByVal nLength As Integer)
-        Dim aby(nLength - 1) As Byte
-        Marshal.Copy(pSrc, aby, 0, nLength)
-        Marshal.Copy(aby, 0, pDst, nLength)
     End Sub
 
 
@@ -772,7 +765,6 @@ Public Class CBinaryData
         Dim nCount As Short
         Dim nId As Byte
         Dim nLen As Integer
-        Dim pdata1 As IntPtr
         Dim oDataList As SortedList
 
         CheckRange(nOffset, LEN_BYTE)
@@ -790,13 +782,7 @@ Public Class CBinaryData
             nOffset += 2
             CheckRange(nOffset, nLen * LEN_SHORT)
             ReDim anData(nLen - 1)
-            pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_SHORT)
-            Try
-                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_SHORT)
-                Marshal.Copy(pdata1, anData, 0, nLen)
-            Finally
-                Marshal.FreeCoTaskMem(pdata1)
-            End Try
+            Marshal.Copy(New IntPtr(pData.ToInt64 + nOffset), anData, 0, nLen)
             nOffset += nLen * LEN_SHORT
             oDataList.Add(nId, anData)
         Next nI1
@@ -809,7 +795,6 @@ Public Class CBinaryData
         Dim nCount As Short
         Dim nId As Byte
         Dim nLen As Integer
-        Dim pdata1 As IntPtr
         Dim oDataList As SortedList
 
         CheckRange(nOffset, LEN_BYTE)
@@ -827,13 +812,7 @@ Public Class CBinaryData
             nOffset += 2
             CheckRange(nOffset, nLen * LEN_INT)
             ReDim anData(nLen - 1)
-            pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_INT)
-            Try
-                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * 4)
-                Marshal.Copy(pdata1, anData, 0, nLen)
-            Finally
-                Marshal.FreeCoTaskMem(pdata1)
-            End Try
+            Marshal.Copy(New IntPtr(pData.ToInt64 + nOffset), anData, 0, nLen)
             nOffset += nLen * LEN_INT
             oDataList.Add(nId, anData)
         Next nI1
@@ -846,7 +825,6 @@ Public Class CBinaryData
         Dim nCount As Short
         Dim nId As Byte
         Dim nLen As Integer
-        Dim pdata1 As IntPtr
         Dim oDataList As SortedList
 
         CheckRange(nOffset, LEN_BYTE)
@@ -864,13 +842,7 @@ Public Class CBinaryData
             nOffset += 2
             CheckRange(nOffset, nLen * LEN_SINGLE)
             ReDim afData(nLen - 1)
-            pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_SINGLE)
-            Try
-                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_SINGLE)
-                Marshal.Copy(pdata1, afData, 0, nLen)
-            Finally
-                Marshal.FreeCoTaskMem(pdata1)
-            End Try
+            Marshal.Copy(New IntPtr(pData.ToInt64 + nOffset), afData, 0, nLen)
             nOffset += nLen * LEN_SINGLE
             oDataList.Add(nId, afData)
         Next nI1
@@ -883,7 +855,6 @@ Public Class CBinaryData
         Dim nCount As Short
         Dim nId As Byte
         Dim nLen As Integer
-        Dim pdata1 As IntPtr
         Dim oDataList As SortedList
 
         CheckRange(nOffset, LEN_BYTE)
@@ -901,13 +872,7 @@ Public Class CBinaryData
             nOffset += 2
             CheckRange(nOffset, nLen * LEN_DOUBLE)
             ReDim adData(nLen - 1)
-            pdata1 = Marshal.AllocCoTaskMem(nLen * LEN_DOUBLE)
-            Try
-                CopyBlock(pdata1, New IntPtr(pData.ToInt64 + nOffset), nLen * LEN_DOUBLE)
-                Marshal.Copy(pdata1, adData, 0, nLen)
-            Finally
-                Marshal.FreeCoTaskMem(pdata1)
-            End Try
+            Marshal.Copy(New IntPtr(pData.ToInt64 + nOffset), adData, 0, nLen)
             nOffset += nLen * LEN_DOUBLE
             oDataList.Add(nId, adData)
         Next nI1
