@@ -372,7 +372,7 @@ Public Class CConfirmationData
            & "      [Country] = [parCountry] AND [Exchange] = [parExchange] AND " _
            & "      [SymbolType] = [parSymbolType] AND [Date] = [parDate];"
         ' Both by-order deletes match on the same eight columns. Their parameter names must stay
-        ' equal to those set in RemoveOpen and RemoveHistorical, and parSymbolType is declared
+        ' equal to those SetOrderKey sets, and parSymbolType is declared
         ' Int.
         sHistDelByOrderSQL = "Parameters [parBrokerage] Text, [parAccountName] Text, " _
            & "           [parOrderNumber] Text, [parSymbol] Text, [parCountry] Text, " _
@@ -472,14 +472,7 @@ Public Class CConfirmationData
         ' This lookup matches the same eight key fields, with the same values, as RemoveOpen, so
         ' after the delete it is normally empty and the new order is written.
         queDef = moBrokerageDB.CreateQueryDef("", sSQL)
-        queDef.Parameters("parBrokerage").Value = msBroker
-        queDef.Parameters("parAccountName").Value = oOrder.AccountName
-        queDef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
-        queDef.Parameters("parSymbol").Value = oOrder.Symbol
-        queDef.Parameters("parCountry").Value = oOrder.Country
-        queDef.Parameters("parExchange").Value = oOrder.Exchange
-        queDef.Parameters("parSymbolType").Value = oOrder.SymbolType
-        queDef.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+        SetOrderKey(queDef, oOrder)
         rsConfirm = queDef.OpenRecordset(DAO.RecordsetTypeEnum.dbOpenDynaset)
 
         If rsConfirm.EOF = True Then
@@ -711,22 +704,7 @@ Public Class CConfirmationData
 
         'rem the order from the history file as well
         queDef = moBrokerageDB.QueryDefs(sOrderTable & QUERYDEF_DELETE_HIST)
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parBrokerage").Value = msBroker
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parAccountName").Value = oOrder.AccountName
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parSymbol").Value = oOrder.Symbol
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parCountry").Value = oOrder.Country
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parExchange").Value = oOrder.Exchange
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parSymbolType").Value = oOrder.SymbolType
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+        SetOrderKey(queDef, oOrder)
         queDef.Execute()
     End Sub
 
@@ -745,22 +723,22 @@ Public Class CConfirmationData
         ' Looking up a stored query that does not exist raises an error, so SetupQueryDefs must
         ' already have run against this database.
         queDef = moBrokerageDB.QueryDefs(sOrderTable & QUERYDEF_DELETE_OPEN)
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parBrokerage").Value = msBroker
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parAccountName").Value = oOrder.AccountName
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parSymbol").Value = oOrder.Symbol
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parCountry").Value = oOrder.Country
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parExchange").Value = oOrder.Exchange
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parSymbolType").Value = oOrder.SymbolType
-        'UPGRADE_WARNING: Couldn't resolve default property of object queDef.Parameters. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-        queDef.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
+        SetOrderKey(queDef, oOrder)
         queDef.Execute()
+    End Sub
+
+    ''' <summary>
+    ''' Sets the eight key fields of an order on a query declared with the by-order parameters
+    ''' (the stored delete queries and InsertOpen's lookup).
+    ''' </summary>
+    Private Sub SetOrderKey(ByVal queDef As DAO.QueryDef, ByVal oOrder As ZenveLor.IOrder)
+        queDef.Parameters("parBrokerage").Value = msBroker
+        queDef.Parameters("parAccountName").Value = oOrder.AccountName
+        queDef.Parameters("parOrderNumber").Value = oOrder.OrderNumber
+        queDef.Parameters("parSymbol").Value = oOrder.Symbol
+        queDef.Parameters("parCountry").Value = oOrder.Country
+        queDef.Parameters("parExchange").Value = oOrder.Exchange
+        queDef.Parameters("parSymbolType").Value = oOrder.SymbolType
+        queDef.Parameters("parDate").Value = DateFormatToUS(oOrder.OrderDate)
     End Sub
 End Class
