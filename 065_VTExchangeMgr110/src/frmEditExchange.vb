@@ -68,6 +68,7 @@ Friend Class frmEditExchange
 		Try
 			Dim iRowNum As Integer
 			Dim i As Integer
+			Dim aSessionIdx As New System.Collections.Generic.List(Of Integer)
 			If tdbSessions.SelectedRows.Count = 0 Then Exit Sub
 			
 			iRowNum = tdbSessions.SelectedRows.Item(0)
@@ -75,11 +76,17 @@ Friend Class frmEditExchange
 			For i = tdbSessions.SelectedRows.Count - 1 To 0 Step -1
 				' Takes the 1-based "#" cell of the selected row, not its grid position, because
 				' the view is sorted differently from the session list.
-				moExchange.DeleteSession(CInt(tdbSessions.Item(tdbSessions.SelectedRows.Item(i), 0)) - 1)
+				aSessionIdx.Add(CInt(tdbSessions.Item(tdbSessions.SelectedRows.Item(i), 0)) - 1)
 				mdvSessions.Delete(tdbSessions.SelectedRows.Item(i))
 			Next i 
 			
-			If iRowNum < mdtSessions.Rows.Count - 1 Then tdbSessions.SelectedRows.Add(iRowNum)
+			aSessionIdx.Sort()
+			For i = aSessionIdx.Count - 1 To 0 Step -1
+				moExchange.DeleteSession(aSessionIdx(i))
+			Next i
+			LoadData()
+			
+			If iRowNum < mdtSessions.Rows.Count Then tdbSessions.Row = iRowNum : tdbSessions.SelectedRows.Add(iRowNum)
 
 			lblNumSessions.Text = moExchange.SessionCount.ToString
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -96,6 +103,7 @@ Friend Class frmEditExchange
 				' Column 0 holds "#" for the current row. A value of 3 opens session index 2.
 				Call oFrmSession.Initialize(moExchange, Integer.Parse(tdbSessions.Columns.Item(0).Text) - 1, False)
 				oFrmSession.ShowDialog(Me)
+				Call oFrmSession.Dispose()
 				LoadData()
 			End If
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -129,7 +137,7 @@ Friend Class frmEditExchange
 			
 			If cmbDailyBarsInWeekend.SelectedIndex < 0 Then
 				MsgBox("Please select a valid value.", MsgBoxStyle.Exclamation)
-				cmbTimeZone.Focus()
+				cmbDailyBarsInWeekend.Focus()
 				Exit Sub
 			End If
 			
