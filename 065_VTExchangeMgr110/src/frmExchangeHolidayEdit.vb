@@ -61,7 +61,7 @@ Friend Class frmExchangeHolidayEdit
 
             ' If the default country is not in the list, the first country is used. Setting
             ' SelectedIndex raises SelectedIndexChanged, which loads the exchanges.
-            If lstCountries.SelectedIndex < 0 Then
+            If lstCountries.SelectedIndex < 0 AndAlso lstCountries.Items.Count > 0 Then
                 lstCountries.SelectedIndex = 0
             End If
 
@@ -102,6 +102,7 @@ Friend Class frmExchangeHolidayEdit
             GetExchangeSessionTimeInfo(msCountry, msExchange, dStartTime, dEndTime)
             fHoliday.Initialize(Me, msCountry, msExchange, dStartTime, dEndTime)
             fHoliday.ShowDialog(Me)
+            fHoliday.Dispose()
 
         Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sOSStack)
 
