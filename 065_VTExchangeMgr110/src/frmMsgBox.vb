@@ -26,7 +26,7 @@ Partial Friend Class frmMsgBox
 
 	Sub Activate_Form(ByVal sTitle As String, ByVal sCaption As String, ByVal nTimeout As Short)
 		
-		Dim oGr As System.Drawing.Graphics
+		Dim oGr As System.Drawing.Graphics = Nothing
 		
 		Try
 			oGr = Me.CreateGraphics
@@ -54,7 +54,7 @@ Partial Friend Class frmMsgBox
 				If Asc(Mid(sCaption, i, 1)) = 13 Then
 					nLines = nLines + 1
 					nLastCR = i
-				ElseIf oGr.MeasureString(Mid(sCaption, i, i - nLastCR), Me.Font).Height > Me.lblMessage.Width Then 
+				ElseIf oGr.MeasureString(Mid(sCaption, nLastCR + 1, i - nLastCR), Me.Font).Width > Me.lblMessage.Width Then 
 					nLines = nLines + 1
 					nLastCR = i
 				End If
@@ -112,6 +112,8 @@ Partial Friend Class frmMsgBox
 			LogError(ex, Err.Number, Err.Description, True)
 			
 			Exit Sub
+		Finally
+			If oGr IsNot Nothing Then oGr.Dispose()
 		End Try
 	End Sub
 	
@@ -149,7 +151,8 @@ Partial Friend Class frmMsgBox
             Dim fElapsed As Double
 
             Try
-                fElapsed = System.Math.Abs(DateAndTime.Timer - mfTimer)
+                fElapsed = DateAndTime.Timer - mfTimer
+                If fElapsed < 0 Then fElapsed = fElapsed + 86400
 
                 ' A timeout of 0 closes the form on one of the first ticks.
                 If fElapsed > mnTimeoutNumSec Then
