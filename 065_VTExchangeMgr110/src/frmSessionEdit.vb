@@ -113,6 +113,7 @@ Friend Class frmSessionEdit
             With moExchange
                 ' AddSession gets only hour and minute, so any seconds in the times are dropped.
                 .AddSession(mnStartWDay, Hour(mdStartTime), Minute(mdStartTime), mnEndWDay, Hour(mdEndTime), Minute(mdEndTime))
+                .SetSessionName(.SessionCount - 1, msName)
                 mbDirty = False
             End With
         End If
