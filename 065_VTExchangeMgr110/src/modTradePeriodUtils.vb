@@ -247,9 +247,11 @@ Friend Module modTradePeriodUtils
          Return sRet
       Catch exc As Exception
          sRet = ""
-         For i = 0 To nLen - 1
-            sRet = sRet & Format$(awString(i), "") & ","
-         Next i
+         If awString IsNot Nothing Then
+            For i = 0 To Math.Min(CInt(nLen), awString.Length) - 1
+               sRet = sRet & Format$(awString(i), "") & ","
+            Next i
+         End If
          Call Log("StringFromWChar: WString=" & sRet)
          LogError(exc, Err.Number, exc.Message, False)
          Return ""
