@@ -42,6 +42,7 @@ Imports VTReportingEngine110
 			For ii1 = 0 To 5
 				Me.matPatternInfo(ii1).sPattern = a_sEMPTY_CHART
 				Me.matPatternInfo(ii1).sShortName = a_sEMPTY_SHORT_NAME
+				Me.matPatternInfo(ii1).sDescription = a_sEMPTY_DESCRIPTION
 				Me.matPatternInfo(ii1).nDirection = a_nEMPTY_DIRECTION
 				Me.matPatternInfo(ii1).nStrength = a_nEMPTY_STRENGTH
 				Me.matPatternInfo(ii1).dDate = sEMPTY_DATE
