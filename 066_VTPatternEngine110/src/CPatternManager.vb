@@ -173,6 +173,7 @@ Public Class CPatternManager
 
             Dim nIndex As Integer = CPatternUtils.PatternIndex(matPatternInfo, sPatternID)
             matPatternInfo(nIndex).bEnabled = bEnable
+            Return True
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSave)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSave, False)
@@ -927,6 +928,7 @@ Public Class CPatternManager
 
             ' Load the pre-computed strengths.  This list is used for selecting the strength of new
             '   pattern needs as well as determining the "Pattern strength" filter value.
+            mbClassificationsLoaded = False
             Threading.ThreadPool.QueueUserWorkItem(AddressOf LoadClassificationsDoIt)
 
             moResults.ResetCache()
@@ -1080,6 +1082,9 @@ Public Class CPatternManager
                 For Each tPattern In gcolPatterns.Values
                     tPattern.NumBarsToRun = mnMaxBars
                 Next
+                For x = 0 To matPatternInfo.Length - 1
+                    matPatternInfo(x).Pattern.NumBarsToRun = mnMaxBars
+                Next x
             End If
 
             ' Update counters of number of patterns used and number of patterns enabled.
@@ -1406,6 +1411,8 @@ SKIP_SAVE:
                         sShortClass = Right(sClass, sClass.Length - sClass.IndexOf(".") - 1)
                         If sShortClass = "CPatternFibonacci3" Then
                             tCustomPattern = New VTPatternsThree110.CPatternFibonacci3
+                        ElseIf sShortClass = "CPatternCandle3" Then
+                            tCustomPattern = New VTPatternsThree110.CPatternCandle3
                         ElseIf sShortClass = "CPatternGap3" Then
                             tCustomPattern = New VTPatternsThree110.CPatternGap3
                         ElseIf sShortClass = "CPatternSaucer3" Then
@@ -1468,6 +1475,7 @@ SKIP_SAVE:
                 ' The settings hold a new instance created from the ProgID, not the registered
                 ' object. Only the custom name is copied over from the registered one.
                 tPattern = CreateObject(.oPlotInfo.ProgID)
+                tPattern.NumBarsToRun = mnMaxBars
                 .oPlotInfo.Plottable = tPattern
 
                 .Pattern.CustomName = CType(gcolPatterns(sClass), CPatternBase).CustomName
