@@ -289,6 +289,11 @@ Public Class CPatternPlotManager
                 Next i
             End If
 
+            If Not moPivotPlot Is Nothing Then
+                CType(moPivotPlot, CSystemPlotExBase).Terminate(False)
+                moPivotPlot = Nothing
+            End If
+
             moDP = Nothing
             moPicture = Nothing
             moGraphManager = Nothing
@@ -1063,7 +1068,7 @@ Public Class CPatternPlotManager
                                 bSkipAssistant = MostRecentAssistant(tLocalAssistInfo(nLoopPattern), nFirstRec, nLastRec) = False
                             ElseIf mtPlotSettings.nAssistantVisibility = enuPatternVisibility.enuPatternVisibilityRightEdge Then
                                 'check right edge bullets only for pattern.
-                                bSkipAssistant = moDP.FindRecordByTBO(tLocalAssistInfo(nLoopPattern).nEndTBO) < nLastRec - mtPlotSettings.nRightEdge
+                                bSkipAssistant = moDP.FindRecordByTBO(tLocalAssistInfo(nLoopPattern).nEndTBO) < nLastRec - mtPlotSettings.nRightEdge + 1
                             End If
                         End If
 
@@ -1648,9 +1653,8 @@ Public Class CPatternPlotManager
             nPivotHighRec = oPivots.ArrayIntegerData(0)
             nPivotLowRec = oPivots.ArrayIntegerData(1)
 
-            ' The arrays get one more element than the larger upper bound. CShort throws
-            ' OverflowException above 32767.
-            nRealPivotCount = CShort(IIf(UBound(nPivotHighRec) > UBound(nPivotLowRec), UBound(nPivotHighRec), UBound(nPivotLowRec)))
+            ' The arrays get one more element than the larger upper bound.
+            nRealPivotCount = CInt(IIf(UBound(nPivotHighRec) > UBound(nPivotLowRec), UBound(nPivotHighRec), UBound(nPivotLowRec)))
             ReDim nPivotRecords(nRealPivotCount)
             ReDim fPivotPrice(nRealPivotCount)
 
