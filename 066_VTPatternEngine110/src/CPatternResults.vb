@@ -407,12 +407,17 @@ Friend Class CPatternResults
             'Iterate cache
             For Each oResults In moCache.CacheData
                 'Locate the record to update, or add a new one
-                mnSymbolIndex = GetSymbolIndex(oResults.Symbol, _
-                                             oResults.Country, _
-                                             oResults.Exchange, _
-                                             oResults.SymbolType, _
-                                             oResults.Periodicity, _
-                                             oResults.Compression)
+                mbMemoryDatabase = False
+                Try
+                    mnSymbolIndex = GetSymbolIndex(oResults.Symbol, _
+                                                 oResults.Country, _
+                                                 oResults.Exchange, _
+                                                 oResults.SymbolType, _
+                                                 oResults.Periodicity, _
+                                                 oResults.Compression)
+                Finally
+                    mbMemoryDatabase = True
+                End Try
                 ' Each record is located by symbol index and then edited in place, or added when
                 ' no match is found.
                 oPatternRst.Seek("=", mnSymbolIndex)
@@ -709,13 +714,27 @@ Friend Class CPatternResults
             Next tResult
 
             'Resave all.
-            SaveResults(atNewResults, _
-                        oDP.Symbol, _
-                        oDP.Country, _
-                        oDP.Exchange, _
-                        oDP.SymbolType, _
-                        oDP.Periodicity, _
-                        oDP.Compression)
+            If atNewResults Is Nothing Then
+                If mbMemoryDatabase Then
+                    Dim oResults As CPatternResult
+                    SyncLock moCache
+                        oResults = CType(moCache.GetItem(sKey), CPatternResult)
+                        If Not oResults Is Nothing Then oResults.Results = Nothing
+                    End SyncLock
+                Else
+                    Dim oDel As dao.QueryDef = goDBResults.CreateQueryDef("", "Delete From [" & SQLFixup(PATTERNS_TABLE) & "] Where [SymbolIndex] = [parSymbolIndex]")
+                    oDel.Parameters("parSymbolIndex").Value = mnSymbolIndex
+                    oDel.Execute()
+                End If
+            Else
+                SaveResults(atNewResults, _
+                            oDP.Symbol, _
+                            oDP.Country, _
+                            oDP.Exchange, _
+                            oDP.SymbolType, _
+                            oDP.Periodicity, _
+                            oDP.Compression)
+            End If
 
         End If
 
