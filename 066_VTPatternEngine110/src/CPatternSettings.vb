@@ -133,9 +133,15 @@ Public Class CPatternSettings
                        Return iRes
                    End If
 
+                   ' When either list holds a code the other lacks, the smallest such codes decide.
+                   iRes = String.CompareOrdinal(FirstMissingCode(Me.colSubPatterns, oComp.colSubPatterns), FirstMissingCode(oComp.colSubPatterns, Me.colSubPatterns))
+                   If iRes <> 0 Then
+                       Return iRes
+                   End If
+
                    For Each oPattern As CSubPatternSettings In .Values
-                       ' The lookup uses the other list's key comparer. A code absent from the
-                       ' other list ends the comparison with 1.
+                       ' The lookup uses the other list's key comparer. Codes absent from the
+                       ' other list were handled above.
                        If Not oComp.colSubPatterns.ContainsKey(oPattern.PatternCode) Then
                            Return 1
                        End If
@@ -156,6 +162,17 @@ Public Class CPatternSettings
 
            End Try
 
+       End Function
+
+       ' Returns the ordinally smallest key of colFrom that colIn does not contain, or Nothing.
+       Private Shared Function FirstMissingCode(ByVal colFrom As SortedList(Of String, CSubPatternSettings), ByVal colIn As SortedList(Of String, CSubPatternSettings)) As String
+           Dim sFirst As String = Nothing
+           For Each sCode As String In colFrom.Keys
+               If Not colIn.ContainsKey(sCode) AndAlso (sFirst Is Nothing OrElse String.CompareOrdinal(sCode, sFirst) < 0) Then
+                   sFirst = sCode
+               End If
+           Next sCode
+           Return sFirst
        End Function
 
        ''' <summary>
