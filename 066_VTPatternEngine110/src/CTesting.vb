@@ -239,6 +239,7 @@ Public Class CTesting
             Dim oDP As ZenveLor.IOTDP
             Dim InDataStore1 As CPatternBase
             Dim sCurrentTest As String = ""
+            Dim nFailedBefore As Integer = nNumFailed
 
             nNumTests += 1
             If gcolPatterns Is Nothing OrElse nPatternIndex > gcolPatterns.Count - 1 Then
@@ -326,11 +327,11 @@ Public Class CTesting
                             End If
 
                         Next nRec
-                        ' Since nNumFailed is the caller's running total, a failure counted before
-                        ' this call also stops the loops after the first dataset pass.
-                        If nNumFailed > 0 Then Exit For
+                        ' Only a failure counted during this call stops the loops; failures the
+                        ' caller counted earlier do not.
+                        If nNumFailed > nFailedBefore Then Exit For
                     Next nStartRec
-                    If nNumFailed > 0 Then Exit For
+                    If nNumFailed > nFailedBefore Then Exit For
                 Next nTest
 
                 If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed against bad data.")
@@ -406,7 +407,7 @@ Public Class CTesting
                 ' along with i.
                 For i = oDP.NumRec - 1 To 1 Step -1
                     oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
-                    If (i = oDP.NumRec - 1) And (oResults IsNot Nothing AndAlso oResults.Length > 0) Then
+                    If (i = nStartNumRec - 1) And (oResults IsNot Nothing AndAlso oResults.Length > 0) Then
                         ReDim oResultsPrev(oResults.Length - 1)
                         oResults.CopyTo(oResultsPrev, 0)
                     End If
@@ -540,12 +541,13 @@ Public Class CTesting
                         ' Now get the pattern results on this DP to test against
                         '
                         oResultsPrev = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
-                        ' This Exit For leaves the nStartRec loop, so an empty result set on
-                        ' dataset 0 also skips dataset 1 for this test.
-                        If oResultsPrev Is Nothing OrElse oResultsPrev.Length = 0 Then Exit For
+                        ' This Continue For moves on to the next dataset, so an empty result set
+                        ' on dataset 0 does not skip dataset 1 for this test.
+                        If oResultsPrev Is Nothing OrElse oResultsPrev.Length = 0 Then Continue For
+                        nEndRec = 0
                         For i = 0 To oResultsPrev.Length - 1
-                            ' nEndRec is declared outside all the loops and only grows, so it
-                            ' carries over between results, datasets and tests. A result is tested
+                            ' nEndRec is reset for each dataset and only grows within it, so it
+                            ' carries over between results. A result is tested
                             ' only when its break record lies past the highest break record
                             ' handled so far.
                             If (nEndRec < oDP.FindRecordByDate(oResultsPrev(i).dEndDate)) Then
@@ -590,7 +592,7 @@ Public Class CTesting
                                     ' Re-evaluate the pattern
                                     '
                                     oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
-                                    If (oResults IsNot Nothing) AndAlso (oResults.Length >= i) Then
+                                    If (oResults IsNot Nothing) AndAlso (oResults.Length > i) Then
 
                                         Array.Sort(oResultsPrev, New CResultsComparer)
                                         Array.Sort(oResults, New CResultsComparer)
@@ -633,7 +635,7 @@ Public Class CTesting
                                     ' Re-evaluate the pattern
                                     '
                                     oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
-                                    If (oResults IsNot Nothing) AndAlso (oResults.Length >= i) Then
+                                    If (oResults IsNot Nothing) AndAlso (oResults.Length > i) Then
 
                                         Array.Sort(oResults, New CResultsComparer)
 
