@@ -457,7 +457,9 @@ Friend Class frmPatterns
                 nPatternVisibility = enuPatternVisibility.enuPatternVisibilityRightEdge
         End Select
 
-        nBarsToRun = CInt(txtBarsToRun.Text)
+        If IsNumeric(txtBarsToRun.Text) Then
+            nBarsToRun = CInt(txtBarsToRun.Text)
+        End If
 
         ' An invalid tolerance leaves nRightEdge as the caller passed it, because the parameter is
         ' ByRef and is not assigned.
