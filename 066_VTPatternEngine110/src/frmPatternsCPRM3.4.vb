@@ -561,7 +561,9 @@ Partial Friend Class frmPatternsCPRM3
         End Select
 
         'determine the bars to run
-        nBarsToRun = CInt(Me.txtBarsToRun.Text)
+        If IsNumeric(Me.txtBarsToRun.Text) Then
+            nBarsToRun = CInt(Me.txtBarsToRun.Text)
+        End If
 
         'determine the right edge
         If IsNumeric(Me.txtRightEdge.Text) Then
