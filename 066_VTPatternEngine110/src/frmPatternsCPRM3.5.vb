@@ -418,7 +418,7 @@ Partial Friend Class frmPatternsCPRM3
                 If matPatterns(i).bCustom Then
                     ' Custom patterns show their CustomName. Built-in patterns show the Plottable
                     ' name.
-                    mdtCustomPatterns.Rows.Add(New Object() {matPatterns(i).bEnabled, matPatterns(i).Pattern.CustomName, matPatterns(i).bDisplayInFL, matPatterns(i).oPlotInfo.ProgID, i})
+                    If mdtCustomPatterns IsNot Nothing Then mdtCustomPatterns.Rows.Add(New Object() {matPatterns(i).bEnabled, matPatterns(i).Pattern.CustomName, matPatterns(i).bDisplayInFL, matPatterns(i).oPlotInfo.ProgID, i})
                 Else
                     mdtPatterns.Rows.Add(New Object() {matPatterns(i).bEnabled, matPatterns(i).oPlotInfo.Plottable.Name, matPatterns(i).bDisplayInFL, matPatterns(i).oPlotInfo.ProgID, i})
                 End If
