@@ -71,6 +71,7 @@ Partial Friend Class frmPatternsCPRM3
         Dim iPatternIndex As Integer
         Dim i As Integer
         Dim oPattern As CPatternBase
+        Dim sOldName As String
 
         Try
             ' The rename applies only when exactly one row is selected; with none or several, the
@@ -86,6 +87,7 @@ Partial Friend Class frmPatternsCPRM3
 
             ' The typed name is assigned first, so the duplicate test below checks the proposed
             ' name against the manager.
+            sOldName = oPattern.CustomName
             oPattern.CustomName = Me.txtCustomName.Text.Trim
 
             If txtCustomName.Text.Trim.Length = 0 OrElse goPatternMgr.ContainsCustomPattern(oPattern.ToString, oPattern) Then
@@ -101,7 +103,10 @@ Partial Friend Class frmPatternsCPRM3
 
             End If
 
-            goPatternMgr.EditCustomName(Me.matPatterns(CInt(Me.mdvCustomPatterns(iPatternIndex).Item("Index"))).Pattern.CustomName, Me.txtCustomName.Text.Trim)
+            ' A pattern added in this dialog is the manager's own object, so it gets its old name back
+            ' for the manager to find it by.
+            oPattern.CustomName = sOldName
+            goPatternMgr.EditCustomName(sOldName, Me.txtCustomName.Text.Trim)
 
             Me.matPatterns(CInt(Me.mdvCustomPatterns(iPatternIndex).Item("Index"))).Pattern.CustomName = Me.txtCustomName.Text.Trim
             Me.matPatterns(CInt(Me.mdvCustomPatterns(iPatternIndex).Item("Index"))).bCustom = True
@@ -129,7 +134,7 @@ Partial Friend Class frmPatternsCPRM3
                 If tdbSubPatterns.SelectedRows.Count = 1 Then
                     iRow = tdbSubPatterns.SelectedRows.Item(0)
                     iSelectedIndex = CInt(Me.mdvPatterns(iRow).Item("Index"))
-                    Me.DisplayPatternStatsDataInGrid(CStr(mdtSubPatterns.Rows(iRow).Item("Pattern")))
+                    Me.DisplayPatternStatsDataInGrid(CStr(tdbSubPatterns.Columns("Pattern").CellValue(iRow)))
                 Else
                     ' An empty name is passed when not exactly one row is selected.
                     Me.DisplayPatternStatsDataInGrid("")
