@@ -149,6 +149,10 @@ Friend Class frmResults
         Dim nRow As Integer
         Dim ePatTerm As CPatternPlotManager.enuPatternTerm
         Dim sPatName As String
+        If mdtStatistics Is Nothing Then
+            atPatternInfo = matPatternInfo
+            Exit Sub
+        End If
         For Each oPatternSetting As CPatternSettings In matPatternInfo
             With oPatternSetting
                 For Each oSubPatternSetting In .colSubPatterns.Values
@@ -324,13 +328,13 @@ Friend Class frmResults
 
                                     If oPatternSetting.Pattern.UsesTerm = True Then
                                         ' A row shows checked when all three terms are on.
-                                        ' Otherwise it shows checked unless PatternTerm equals one
+                                        ' Otherwise it shows checked unless PatternTerm is Off or equals one
                                         ' of the three values that leave this row's term out.
                                         ' enuTerm1 rows go with the Short flag, enuTerm2 with
                                         ' Medium and enuTerm3 with Long. GetValues reads them back
                                         ' through the text that TermToString writes into Term.
                                         bEnabled = oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermSML
-                                        If bEnabled = False Then
+                                        If bEnabled = False AndAlso oSubPatternSetting.PatternTerm <> CPatternPlotManager.enuPatternTerm.enuPatternTermOff Then
                                             Select Case atPatStaRes(iCount).mnTerm
                                                 Case ZenveLor.enuTerm.enuTermShort
                                                     bEnabled = Not (oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermMedium OrElse oSubPatternSetting.PatternTerm = CPatternPlotManager.enuPatternTerm.enuPatternTermLong OrElse oSubPatternSetting.PatternTerm = (CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong))
@@ -409,6 +413,8 @@ SkipThisPattern:
         ' Nine widths, one per table column in the order SetupData adds them.
         VelnoMex.CGrid.LoadGrid(oIni, Me.tdbStatistics, New Integer() {50, 150, 50, 50, 50, 50, 50, 50, 10})
 
+        oIni.Dispose()
+
         ' This wrapper raises the SelectionChanged event handled below.
         Me.moGridStatistics = New VelnoMex.CGrid(Me.tdbStatistics, VelnoMex.CGrid.enuMultiSelect.enuMultiSelectSimple, True)
 
@@ -469,7 +475,7 @@ ExitSub:
 
             Dim lRow As Integer
 
-            lRow = Me.tdbStatistics.SelectedRows(0)
+            lRow = CInt(Me.tdbStatistics.Columns("Index").CellValue(Me.tdbStatistics.SelectedRows(0)))
 
             If lRow < 0 Then GoTo ExitSub
             If lRow >= mdtStatistics.Rows.Count Then GoTo ExitSub
