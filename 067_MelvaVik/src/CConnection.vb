@@ -148,7 +148,7 @@ Partial Public Class CConnection
             Try
                 Dim nLen As Integer
 
-                If mnInBufLen < 2 Then Return False
+                If mnInBufLen < 4 Then Return False
                 ' The first four bytes at mnInBufStart hold the packet length, and that length is
                 ' compared against everything buffered. A packet counts as complete only once that
                 ' many bytes are present. For example, a prefix of 120 with 80 bytes buffered
@@ -334,9 +334,9 @@ Partial Public Class CConnection
             mbConnecting = True
             CreateSocket()
             ' The first attempt time is kept across repeated BeginConnect calls, so ConnectTimeout
-            ' covers the whole series of attempts. CheckConnectStatus clears it on timeout, so the
-            ' next attempt starts a new window.
-            If mdBeginConnectTime = System.DateTime.MinValue Then
+            ' covers the whole series of attempts. CheckConnectStatus clears it on timeout, and a
+            ' completed connect ends the series, so the next attempt starts a new window.
+            If mdBeginConnectTime = System.DateTime.MinValue OrElse mdEndConnectTime >= mdBeginConnectTime Then
                 mdBeginConnectTime = Now
             End If
             moSocket.BeginConnect(moEndPoint, AddressOf ConnectCallback, Me)
@@ -548,7 +548,7 @@ Partial Public Class CConnection
         Try
             bReaderLocked = True
             'Should have at least one packet
-            If mnInBufLen < 2 Then Return False
+            If mnInBufLen < 4 Then Return False
             nLen = System.BitConverter.ToInt32(mabyInBuf, mnInBufStart)
             'If we don't have the right lenth, just return (should never happen)
             If nLen <= 0 Or mnInBufLen < nLen Then Return False
@@ -566,7 +566,7 @@ Partial Public Class CConnection
         Catch e As System.Threading.ThreadAbortException
             Throw e
         Catch e As Exception
-            moSockLock.ReleaseWriterLock()
+            If bReaderLocked Then moSockLock.ReleaseReaderLock()
             bReaderLocked = False
             LogException(e)
             Disconnect()
@@ -599,7 +599,7 @@ Partial Public Class CConnection
             Throw GetException(e)
         End Try
 
-        If bConsume Then Consume(mnInBufLen)
+        If bConsume Then Consume(nNumBytes)
     End Sub
 
     Public Function GetInput(ByVal bConsume As Boolean) As String
@@ -611,9 +611,10 @@ Partial Public Class CConnection
         moSockLock.AcquireReaderLock()
         Try
             If mnInBufLen > 0 Then
-                sRet = System.Text.Encoding.UTF8.GetString(mabyInBuf, mnInBufStart, mnInBufLen)
+                Dim nLen As Integer = mnInBufLen
+                sRet = System.Text.Encoding.UTF8.GetString(mabyInBuf, mnInBufStart, nLen)
                 moSockLock.ReleaseReaderLock()
-                If bConsume Then Consume(mnInBufLen)
+                If bConsume Then Consume(nLen)
             Else
                 moSockLock.ReleaseReaderLock()
             End If
@@ -641,7 +642,7 @@ Partial Public Class CConnection
                 sData = System.Text.Encoding.ASCII.GetString(mabyInBuf, mnInBufStart, mnInBufLen)
                 moSockLock.ReleaseReaderLock()
                 'Reader lock is released before the writer lock is set
-                If bConsume Then Consume(mnInBufLen)
+                If bConsume Then Consume(nNumBytes)
             Else
                 moSockLock.ReleaseReaderLock()
             End If
@@ -1076,7 +1077,7 @@ Partial Public Class CConnection
             End If
             Throw GetException(e)
         Finally
-            If bBlock Then moSocket.Blocking = bOrigBlocking
+            If bBlock AndAlso Not oFileStream Is Nothing Then moSocket.Blocking = bOrigBlocking
             If Not oFileStream Is Nothing Then oFileStream.Close()
         End Try
     End Sub
@@ -1338,6 +1339,7 @@ Partial Public Class CConnection
     Private Sub CreateSocket()
         ' Each call makes a new socket in the endpoint's address family, so reconnecting after
         ' Close starts fresh and IPv6 endpoints work.
+        If Not moSocket Is Nothing Then moSocket.Close()
         moSocket = New System.Net.Sockets.Socket(moEndPoint.Address.AddressFamily, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
         SetRemoteHost()
         SetSocketOptions()
