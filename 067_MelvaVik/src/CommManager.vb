@@ -153,8 +153,8 @@ Imports ZenveLor
                 End Try
             End If
 
-            ' The count is changed without a lock. Both worker threads also decrement it.
-            mnCount += 1
+            ' The count is changed atomically. Both worker threads also decrement it.
+            Interlocked.Increment(mnCount)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEndFunc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEndFunc, False)
@@ -241,6 +241,7 @@ Imports ZenveLor
                                 ' deadlock.
                                 moToConnectLock.AcquireWriterLock()
                                 moListToConnect.Add(oConnection.Handle, oConnection)
+                                Interlocked.Increment(mnCount)
                                 moToConnectLock.ReleaseWriterLock()
                             Else
                                 CFileLog.TraceInfo("ConnectionPool.ProcessDataThread", "Handle {0}: connection disconnected: Data Errors={1}, Connected={2}, Canceled={3}", oConnection.Handle, bDataError, oConnection.Connected, oConnection.Canceled)
@@ -267,7 +268,7 @@ Imports ZenveLor
                         If (moProcessDataThread.MustStop) Then Exit For
 
                         moListConnected.Remove(oConnection.Handle)
-                        mnCount -= 1
+                        Interlocked.Decrement(mnCount)
                     Next oConnection
                     ' The list is a Static local, so it is emptied after every pass.
                     saDisconnected.Clear()
@@ -364,7 +365,7 @@ Imports ZenveLor
                     'Remove the newly connected or canceled ones from toconnect queue 
                     For Each oConnection In saConnected
                         moListToConnect.Remove(oConnection.Handle)
-                        mnCount -= 1
+                        Interlocked.Decrement(mnCount)
                     Next
 
                     saConnected.Clear()
@@ -656,13 +657,18 @@ End Class
                         ' Select has left only readable listening sockets, which have a pending
                         ' connection, so Accept returns without waiting.
                         oNewSocket = oCurSocket.Accept
-                        oIP = CType(oNewSocket.RemoteEndPoint, IPEndPoint).Address
+                        Try
+                            oIP = CType(oNewSocket.RemoteEndPoint, IPEndPoint).Address
 
-                        CFileLog.TraceInfo("CommManager", "Received incoming connection on adapter {0}, IP={1}", mnAdapter, oIP.ToString)
+                            CFileLog.TraceInfo("CommManager", "Received incoming connection on adapter {0}, IP={1}", mnAdapter, oIP.ToString)
 
-                        oConnection = New CConnection(moCommServer.Protocol.PerfCategory, oNewSocket)
-                        oConnection.ConnectionType = enuConnectionType.enuServer
-                        moCommServer.ProcessNewConnection(oConnection)
+                            oConnection = New CConnection(moCommServer.Protocol.PerfCategory, oNewSocket)
+                            oConnection.ConnectionType = enuConnectionType.enuServer
+                            moCommServer.ProcessNewConnection(oConnection)
+                        Catch
+                            oNewSocket.Close()
+                            Throw
+                        End Try
                     Next nIdx
 
                     If (oSelectList.Count = 0) Then
@@ -693,6 +699,7 @@ End Class
                     If (aoSocket(nIdx) IsNot Nothing) Then aoSocket(nIdx).Close()
                     aoSocket(nIdx) = Nothing
                 Next nIdx
+                oSelectList.Clear()
             End Try
         Loop
 
