@@ -111,6 +111,8 @@ Public Class CTradabilityIndex : Inherits CIndicatorBase
                 Exit Sub
             ElseIf oDP.NumRec < Me.mafParamValue(0) Then
                 Exit Sub
+            ElseIf Me.mafParamValue(0) <= 0 Then
+                Exit Sub
             End If
 
             lLastRec = oDP.NumRec - 1
