@@ -61,13 +61,13 @@ Public Class CSystemOpenGap
             afAfterSession = modGapTraderUtils.AfterSessionOpen(oDP, 0, nCutoffTime)
 
             'for each rec in dp, determine bar type and create signal
-            For nR = nStartRec + 1 To nEndRec
+            For nR = Math.Max(nStartRec, 1) To nEndRec
 
-                ' Starting at nStartRec + 1 keeps nR at 1 or more when nStartRec is 0 or more, so
+                ' Starting at nStartRec, but never below 1, keeps nR at 1 or more, so
                 ' PrevClose on daily data never reads record -1. A down bar on a gap-up day gives
                 ' SignalKey2. And does not short-circuit, so DailyOpen and PrevClose run for every
                 ' bar.
-                If adClose(nR) < adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) > modGapTraderUtils.PrevClose(oDP, nR) And afAfterSession(nR) = 0 Then
+                If adClose(nR) < adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) > modGapTraderUtils.PrevClose(oDP, nR) And modGapTraderUtils.PrevClose(oDP, nR) > 0 And afAfterSession(nR) = 0 Then
                     Call oSignals.AddSignal(enuSignals.enuSignalsShort, nR)
                 ElseIf adClose(nR) > adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) < modGapTraderUtils.PrevClose(oDP, nR) And afAfterSession(nR) = 0 Then
                     ' Mirror case: an up bar on a gap-down day.
