@@ -1,6 +1,6 @@
 ''' <summary>
-''' Indicator whose per-bar value is the mean of volume times close over the 15 bars before the
-''' requested record.
+''' Indicator whose per-bar value is the base-10 log of the mean of volume times close over the
+''' 15 bars before the requested record.
 ''' </summary>
 <Microsoft.VisualBasic.ComClass("F6301A8F-4A63-49A6-B5B4-E0CCBED8E2BA", "FB640C1F-C507-4D91-BF98-DEEA407290EB")> _
 Public Class CMeasureAvgVolumePrice
@@ -115,7 +115,7 @@ Public Class CMeasureAvgVolumePrice
 
             ' Example: products summing to 1,500,000 over 15 bars give 100,000.
             nItera = nItera / AVGPERIODS
-            fValue = CSng(Math.Log10(CDbl(nItera)))
+            nItera = CSng(Math.Log10(CDbl(nItera)))
 
             fValue = nItera
 
