@@ -216,7 +216,6 @@ Public Class CMeasureMoneyFlow
         End Get
     End Property
 
-    Private Bars_Back As Integer
     Private Periods As Integer
     ''' <summary>
     ''' Only index 0 is used. Other indices read as 0, and writes to them are ignored.
