@@ -15,7 +15,6 @@ Public Class CMeasureRelativeMomentum
     'Bars Back - the number of bars back from the LAST bar where the Relative Value is the starting
     '   value for TimeRank indicators for intraday.  This value must be the same here as in the 1B measure- EOD will 0.
 
-    Private Bars_Back As Integer
     Private mnNumBars As Integer
     Private moDataCache As VelnoMex.CCustomDataCache
 
@@ -149,9 +148,9 @@ Public Class CMeasureRelativeMomentum
                 If Not FindOpenBar(oDP, lRec, nFirstRecOfDay) Then Return False
                 fLastTradedPrice = afC(nFirstRecOfDay)
                 fLastTradedMP = afM(nFirstRecOfDay)
-                ' This count includes the open bar, so the bar five after the open gives 6. At 6
-                ' or more, lRec - 6 reaches the bar before the day's open.
-                nNumTradeBars = lRec - nFirstRecOfDay + 1
+                ' This count is 0 on the open bar, so the bar five after the open gives 5. At 6
+                ' or more, lRec - 6 reaches back only as far as the day's open bar.
+                nNumTradeBars = lRec - nFirstRecOfDay
 
                 ' With too few bars today for the window, the rate is taken from the day's first
                 ' bar instead.
@@ -264,7 +263,7 @@ Public Class CMeasureRelativeMomentum
             If Not (oDP.Period.Intraday) Then
                 ' This starts at 20 for the 20-bar lookback. Records 0 to 19 keep the 0 from
                 ' ReDim.
-                For lLoop = 20 To oDP.NumRec - 1
+                For lLoop = 20 To Math.Min(oDP.NumRec, afM.Length) - 1
                     '-- Get price 5 days ago.
                     c1Daysback = afC(lLoop - 5)
                     '-- Get close rate 5 days back.
