@@ -143,12 +143,12 @@ Public Class CMeasureReversalLT
 
 
         ' Only lRec - 3 through lRec are converted, which are exactly the bars the crossing checks
-        ' read. Example: a histogram of 0.5 on a close of 100 becomes 1000 * 0.5 / 100 = 5. A zero
-        ' close leaves the raw histogram value in place.
+        ' read. Example: a histogram of 0.5 on a close of 100 becomes 1000 * 0.5 / 100 = 5, then
+        ' divided by fFullScale. A zero close leaves the raw histogram value in place.
         For l = lRec - BARS - 1 To lRec
 
             If (fpClose(l) <> 0) Then
-                oPriceMACDHist(l) = 1000 * oPriceMACDHist(l) / fpClose(l)
+                oPriceMACDHist(l) = 1000 * oPriceMACDHist(l) / fpClose(l) / fFullScale
             End If
 
         Next l
