@@ -99,9 +99,9 @@ Public Class CMeasureVelocity
 
 			fValue = 0
 
-			' This also rules out lRec = MOM_BARS, so the live-bar path below can read lRec - 1 -
-			' MOM_BARS.
-			If lRec <= MOM_BARS Then Exit Function
+			' The live-bar path below checks separately that lRec - 1 - MOM_BARS is a valid
+			' index.
+			If lRec < MOM_BARS Then Exit Function
 
 			' The earlier close is the divisor, so a zero there yields no value.
 			If oDP.Close(lRec - MOM_BARS) = 0 Then Exit Function
