@@ -415,6 +415,16 @@ Friend Class CResult
             End If
 
         Next
+
+        'remove trailing records from a previously saved longer array
+        nIdx = afData.Length
+        mrsData.Seek("=", msUniqueID, msSymbol, msCountry, msExchange, mnSymbolType, nPeriodicity, nCompression, dDate, sItem, nIdx)
+        Do While Not mrsData.NoMatch
+            mrsData.Delete()
+            nIdx += 1
+            mrsData.Seek("=", msUniqueID, msSymbol, msCountry, msExchange, mnSymbolType, nPeriodicity, nCompression, dDate, sItem, nIdx)
+        Loop
+
         'update the cache
         moResultsMgr.Cache.UpdateItem(MakeKey(sItem, nPeriodicity, nCompression, dDate), afValue)
 
@@ -514,6 +524,7 @@ Friend Class CResult
             mrsData.Update(, False)
 
         Catch ex As Exception
+            Throw
 
         Finally
             moMemoryStream.Close()
