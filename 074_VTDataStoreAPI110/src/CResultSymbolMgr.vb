@@ -291,7 +291,7 @@ Public Class CResultSymbolMgr
                         "INNER JOIN [" & sFilterTable & "] " & _
                 "ON [SymbolInfo].[Symbol]=[" & sFilterTable & "].[Symbol] " & _
                 "AND [SymbolInfo].[Country]=[" & sFilterTable & "].[Country] " & _
-                "AND [SymbolInfo].[Exchange]=[" & sFilterTable & "].[Exchange] " & _
+                "AND [SymbolInfo].[Exchange]=[" & sFilterTable & "].[ExchangeName] " & _
                 "AND [SymbolInfo].[SymbolType]=[" & sFilterTable & "].[Type] " & _
                 "WHERE [SymbolInfo].[Periodicity] = " & CStr(nPeriodicity) & " AND " & _
                 "      [SymbolInfo].[Compression] = " & CStr(nCompression) & " " & _
