@@ -210,7 +210,7 @@ Public Class CResultsMgr
 
         Dim sNativeInfo As String = String.Empty
         Dim sTableName As String
-        Dim oData As Database
+        Dim oData As Database = Nothing
 
         Try
             sTableName = RESULTS_PREFIX & SafeTableName(sStrategy)
@@ -220,10 +220,12 @@ Public Class CResultsMgr
             If DAOTableExists(oData, sTableName) = True Then
                 oData.Execute("DROP TABLE [" & sTableName & "]")
             End If
-
-            oData.Close()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oData IsNot Nothing Then
+                oData.Close()
+            End If
         End Try
     End Sub
 
@@ -350,6 +352,8 @@ Public Class CResultsMgr
         Dim sDeleteAllSQL As String
         Dim sDeleteItemSQL As String
         Dim i As Integer
+        Dim nErrNumber As Integer
+        Dim sErrDescription As String
 
         On Error GoTo ErrorHandler
 
@@ -445,6 +449,9 @@ Public Class CResultsMgr
                 "[Country] = [parCountry] AND " & _
                 "[Exchange] = [parExchange] AND " & _
                 "[SymbolType] = [parSymbolType] AND " & _
+                "[Periodicity] = [parPeriodicity] AND " & _
+                "[Compression] = [parCompression] AND " & _
+                "[Date] = [parDate] AND " & _
                 "[Item] = [parItem];"
 
 6:      moDBResults.CreateQueryDef(sTableName & QUERYDEF_UPDATE_NAME, sUpdateSQL)
@@ -457,11 +464,16 @@ Public Class CResultsMgr
 
 10:     Exit Sub
 ErrorHandler:
+        nErrNumber = Err.Number
+        sErrDescription = Err.Description
         Log("CResultsMgr SetUpQueryDefs" & CStr(Erl()))
         Log("CResultsMgr SetUpQueryDefs sTableName" & sTableName)
-        Log("CResultsMgr SetUpQueryDefs QueryDef Name" & moDBResults.QueryDefs(i).Name)
+        If i < moDBResults.QueryDefs.Count Then
+            Log("CResultsMgr SetUpQueryDefs QueryDef Name" & moDBResults.QueryDefs(i).Name)
+        End If
         Log("CResultsMgr SetUpQueryDefs " & moDBResults.Name)
         Log("CResultsMgr SetUpQueryDefs " & i)
+        Err.Raise(nErrNumber, "CResultsMgr.SetupQueryDefs", sErrDescription)
 
     End Sub
 
