@@ -97,9 +97,10 @@ Public Class CStopDynamicEights
 
             ' Now loop through the trades, continuing until done:
             bGotSignal = oSignals.GetNextTrade(0, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
-            ' An entry at bar 0 ends the loop. The entry price options below read bar lEntryRec -
+            ' An entry at bar 0 is skipped. The entry price options below read bar lEntryRec -
             ' 1.
-            Do While bGotSignal And (lEntryRec > 0)
+            Do While bGotSignal
+                If lEntryRec > 0 Then
                 ' No stop line drawn yet for the current trade:
                 bActive = False
 
@@ -207,6 +208,7 @@ Public Class CStopDynamicEights
                     PlotLine(lLineStart, fLossLevel, lEndExitBar, fLossLevel, 0, afLongLine, afShortLine, alBarCount, anLineStyle, lLineCount)
                 Else
                     PlotLine(lLineStart, fLossLevel, lEndExitBar, fLossLevel, 1, afLongLine, afShortLine, alBarCount, anLineStyle, lLineCount)
+                End If
                 End If
 
                 bGotSignal = oSignals.GetNextTrade(lStartBar, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
@@ -338,7 +340,7 @@ Public Class CStopDynamicEights
                         Exit Sub
                     End If
                     'Get the next PT level...
-                    If afLow(lRec) > fProfitLevel Then
+                    If afLow(lRec) >= fProfitLevel Then
                         ' These caps return with nExitBar unchanged and no nSigExit.
                         If ((afLow(lRec) - fProfitLevel) / fAmount) > 100 Then
                             Exit Sub
