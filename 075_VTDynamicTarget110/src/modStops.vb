@@ -357,7 +357,7 @@ Module modStops
             ' For example, an entry of 200 at a level of 1.5 gives an offset of 3.
             fOffset = fEntryValue * fLevel / 100.0!
         ElseIf (nUnit = enuPriceUnit.enuPriceUnitPip) AndAlso (oDP.SymbolType = enuSymbolType.enuSymbolTypeForex) Then
-            fOffset = fEntryValue * CSng(oDP.ProfitData.Pip)
+            fOffset = fLevel * CSng(oDP.ProfitData.Pip)
         Else
             ' Pips on a non-forex symbol fall through to here, and fLevel is then used as a raw
             ' price offset.
