@@ -108,7 +108,7 @@ Public Class CDBStop
                             Exit Sub
                         End If
                         ' calculate the stop for next bar
-                        .fNextLossLevel = GetStop(oDP, bLong, lRec, fEntryValue)
+                        .fNextLossLevel = GetStop(oDP, bLong, lRec + 1, fEntryValue)
                     Next
                 Else
                     For lRec = lEntryRec To .nExitBar
@@ -120,7 +120,7 @@ Public Class CDBStop
                             Exit Sub
                         End If
                         ' calculate the stop for next bar
-                        .fNextLossLevel = GetStop(oDP, bLong, lRec, fEntryValue)
+                        .fNextLossLevel = GetStop(oDP, bLong, lRec + 1, fEntryValue)
                     Next
                 End If
             End With
@@ -141,10 +141,11 @@ Public Class CDBStop
             Dim lExitSignal As Integer
             Dim fEntryValue As Single
             Dim bLong As Boolean
-            ' Trades are walked from record 0. A trade signalled at record 0 ends the loop
+            ' Trades are walked from record 0. A trade signalled at record 0 is skipped
             ' because the prior bar would be read.
             Dim bSuccess As Boolean = oSignals.GetNextTrade(0, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
-            While bSuccess And lSigRec > 0
+            While bSuccess
+                If lSigRec > 0 Then
                 Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
                     Case INSStops.enuEntryCalcOptions.enuOpen
@@ -170,6 +171,7 @@ Public Class CDBStop
                     End If
                     fPrevLevel = fNextLevel
                 Next
+                End If
 
                 bSuccess = oSignals.GetNextTrade(lNextRec, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
             End While
