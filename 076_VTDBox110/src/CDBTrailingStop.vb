@@ -106,7 +106,7 @@ Public Class CDBTrailingStop
                 For lIdx = lEntryRec To tExitInfo.nExitBar
                     tExitInfo.fCurrentLossLevel = tExitInfo.fNextLossLevel
 
-                    If alHighLowArr(lIdx) >= tExitInfo.fCurrentLossLevel Then
+                    If tExitInfo.fCurrentLossLevel <> 0 AndAlso alHighLowArr(lIdx) >= tExitInfo.fCurrentLossLevel Then
                         tExitInfo.nExitBar = lIdx
                         tExitInfo.nSigExit = enuStops.enuStopTrailPivot
                         Exit Sub
@@ -147,7 +147,8 @@ Public Class CDBTrailingStop
 
             ' Trades entered at bar 0 are skipped, matching CalculateExit, which leaves them
             ' without a stop.
-            Do While bGetNextTrade And nEntryBar > 0
+            Do While bGetNextTrade
+                If nEntryBar > 0 Then
 
                 'Loop through each bar that has a stop, if the level changes from the day before,
                 'draw a line, otherwise keep trailing
@@ -203,6 +204,8 @@ Public Class CDBTrailingStop
                 If fLCurStop = fLNextStop Then
                     oPlot.PlotPriceLine(lStartBar, fLNextStop, nExitBar, fLNextStop, _
                             manLineColor(0), manLineStyle(0), manLineWidth(0))
+                End If
+
                 End If
 
                 ' nCount from the previous call is the start position for finding the next trade.
