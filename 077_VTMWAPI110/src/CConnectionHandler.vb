@@ -102,11 +102,10 @@ Inherits CProtocolBase
       Disconnect()
 
       Monitor.Enter(Me)
-      CreateConnection(5)
-      Monitor.Exit(Me)
-
       ' Only OnClientConnectionConnected sets this back to True.
       mbConnected = False
+      CreateConnection(5)
+      Monitor.Exit(Me)
    End Sub
 
    Public Overrides Sub OnClientConnectionConnected(ByVal oConnection As CConnection)
