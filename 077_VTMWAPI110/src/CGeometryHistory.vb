@@ -184,6 +184,7 @@ Inherits CConnectionHandler
                   Dim atSymClock(nSymbolCount - 1) As tSymbolClock
 
                   Dim nSymbol As Integer = 0
+                  Dim nSlot As Integer = 0
                   Dim i As Integer
 
                   ' Each set mask bit takes the next dense slot of 4 bytes. The third kept symbol
@@ -191,16 +192,17 @@ Inherits CConnectionHandler
                   For i = 0 To manSymbolId.Length - 1
                      If anMask(i) Then
                         ' Stops at the first slot the record cannot fill.
-                        If nSymbol >= nSymbolCount OrElse nSymbol >= anClockLead.Length OrElse nSymbol >= anClockTrend.Length _
-                           OrElse (nSymbol + 1) * 4 > anData.Length Then Exit For
+                        If nSlot >= nSymbolCount OrElse nSlot >= anClockLead.Length OrElse nSlot >= anClockTrend.Length _
+                           OrElse (nSlot + 1) * 4 > anData.Length Then Exit For
                         atData(nSymbol).lSymbolId = moDistribution.SymbolIdSrvToClient(manSymbolId(i))
                         ' A symbol that maps to 0 is skipped, and nSymbol is not advanced.
                         If atData(nSymbol).lSymbolId <> 0 Then
-                           atData(nSymbol).Unpack(anData, nSymbol * 4)
-                           atSymClock(nSymbol).fClockLeading = anClockLead(nSymbol)
-                           atSymClock(nSymbol).fClockTrend = anClockTrend(nSymbol)
+                           atData(nSymbol).Unpack(anData, nSlot * 4)
+                           atSymClock(nSymbol).fClockLeading = anClockLead(nSlot)
+                           atSymClock(nSymbol).fClockTrend = anClockTrend(nSlot)
                            nSymbol += 1
                         End If
+                        nSlot += 1
                      End If
                   Next
 
