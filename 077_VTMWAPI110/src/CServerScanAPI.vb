@@ -23,7 +23,7 @@ Public Class CServerScanAPI
   Private moGeometryHist As CGeometryHistory
   Private moListPC As SortedList
   ''' <summary>
-  ''' Set as the last step of Initialize and cleared by Terminate; disconnect callbacks are ignored
+  ''' Set early in Initialize, before any resource is set up, and cleared by Terminate; disconnect callbacks are ignored
   ''' while it is False.
   ''' </summary>
   Private mbInitialized As Boolean
@@ -132,10 +132,13 @@ Public Class CServerScanAPI
     ' Losing any one link drops both data links and reconnects the gateway. The gateway's connect
     ' callback then reopens the data links with fresh addresses.
     Threading.Monitor.Enter(moLogin)
-    moGeometryUpd.Disconnect()
-    moGeometryHist.Disconnect()
-    moLogin.Reconnect()
-    Threading.Monitor.Exit(moLogin)
+    Try
+      moGeometryUpd.Disconnect()
+      moGeometryHist.Disconnect()
+      moLogin.Reconnect()
+    Finally
+      Threading.Monitor.Exit(moLogin)
+    End Try
   End Sub
 
   Friend Sub RaiseLogon(ByVal nStatus As enuNSError)
@@ -237,17 +240,16 @@ Public Class CServerScanAPI
         ' Makes a repeat Initialize tear down the previous session first.
         Terminate()
 
+        moTimer = New Timers.Timer(nTimeout * 1000)
+        mbInitialized = True
+
         Call CThreadPool.Initialize("", 15000)
 
         Call moCommManager.Initialize()
 
         Call moLogin.Initialize(asServers(0), nPort, nTimeout, nService, sUser, sPassword)
-        Call moLogin.Connect()
-
-        moTimer = New Timers.Timer(nTimeout * 1000)
         moTimer.Enabled = True
-
-        mbInitialized = True
+        Call moLogin.Connect()
 
       Catch ex As Exception
         CFileLog.LogException(ex)
