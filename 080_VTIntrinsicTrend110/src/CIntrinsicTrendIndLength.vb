@@ -82,10 +82,10 @@ Public Class CIntrinsicTrendIndLength
             End If
             '-------------------------------------------------------------------------------------------------
             Dim nMaxLength As Integer, nBarIndex As Integer
-            ' nMaxLength starts at 0 and becomes the largest pivot bar index seen across all bars.
+            ' nMaxLength starts at 0 and becomes the largest bars-since-pivot length seen across all bars.
             For nBarIndex = 0 To oDP.NumRec - 1
-                If (anPivotBar(nBarIndex)) > nMaxLength Then
-                    nMaxLength = anPivotBar(nBarIndex)
+                If (afLength(nBarIndex)) > nMaxLength Then
+                    nMaxLength = CInt(afLength(nBarIndex))
                 End If
             Next nBarIndex
             Dim afTrendUp(oDP.NumRec() - 1) As Single
