@@ -107,7 +107,7 @@ Public Class CIntrinsicTrendIndLine
                     End If
                 End If
             Next nDPBarIndex
-            If Me.msSymbol.Length Then
+            If Me.msSymbol IsNot Nothing AndAlso Me.msSymbol.Length <> 0 Then
                 ' With a symbol set, nDPBarIndexC is still 0 here. This single call draws the
                 ' whole series with the last bar's style and width, while the colors still vary
                 ' per bar through anColor.
