@@ -100,7 +100,8 @@ Public Class CIntrinsicTrendIndStrength
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r - 1, 50, afCalcBuf, anLineColor, _
                               manLineStyle(0), manLineWidth(0), afTrendStrength, afBot)
                     nStaleTrend = r
-                ElseIf r = oDP.NumRec - 1 Then
+                End If
+                If r = oDP.NumRec - 1 Then
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r, 50, afCalcBuf, anLineColor, _
                               manLineStyle(0), manLineWidth(0), afTrendStrength, afBot)
                 End If
@@ -188,6 +189,7 @@ Public Class CIntrinsicTrendIndStrength
         ' Output length follows afCenter, so abLong and afClose must be at least that long.
         nPeriodsToAvg = afCenter.Length - 1 : ReDim afStrength(nPeriodsToAvg)
         ' EMA weight: nPeriods 3 gives 0.5, and nPeriods 1 gives 1, which means no smoothing.
+        If nPeriods < 1 Then Return False
         fAlpha = 2 / (nPeriods + 1)
         For j = 1 To nPeriodsToAvg
             ' Any change of direction reseeds both averages from this bar alone, dropping the
