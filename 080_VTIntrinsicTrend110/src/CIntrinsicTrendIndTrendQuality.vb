@@ -101,7 +101,8 @@ Public Class CIntrinsicTrendIndTrendQuality
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r - 1, 50, afTPsi, anLineColor, _
                               manLineStyle(0), manLineWidth(0), afLongMinusShort, afBottomThreshold)
                     nStaleTrend = r
-                ElseIf r = oDP.NumRec - 1 Then
+                End If
+                If r = oDP.NumRec - 1 Then
                     ' The last run has no change of direction to close it, so it is drawn up to
                     ' the final bar here.
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r, 50, afTPsi, anLineColor, _
@@ -192,6 +193,7 @@ Public Class CIntrinsicTrendIndTrendQuality
         ' long.
         nPeriodsToAvg = afUpper.Length - 1 : ReDim afQuality(nPeriodsToAvg)
         ' EMA weight: nPeriods 9 gives 0.2, and nPeriods 1 gives 1, which means no smoothing.
+        If nPeriods < 1 Then Return False
         fAlpha = 2 / (nPeriods + 1)
         ' Starts at 1 because each bar is compared with the previous bar's direction. The averages
         ' start at 0 until the first flip reseeds them.
