@@ -88,9 +88,9 @@ Public Class CIntrinsicTrendIndTrendSlope
                 fSum = fSum + Math.Abs(afCalcBuf(j))
             Next
 
-            ' Division binds before the subtraction. For example, fSum 200 over 100 bars gives 5 *
-            ' 2 - 1 = 9, so the lines sit at 9 and -9.
-            fTop = 5 * fSum / oDP.NumRec - 1
+            ' The average runs over the bars after bar 0, whose slope is always 0. For example,
+            ' fSum 198 over 100 bars gives 5 * 198 / 99 = 10, so the lines sit at 10 and -10.
+            fTop = 5 * fSum / (oDP.NumRec - 1)
             fBot = -fTop
             For j = 0 To oDP.NumRec - 1
                 afTop(j) = fTop
