@@ -196,12 +196,12 @@ Public Class CIntrinsicTrendSysBandBounce
                         nPlotBegin = i
                     Else
                         ' The last run has no flip to close it, so it is drawn when the loop
-                        ' reaches nEndRec, using style and width index 2.
+                        ' reaches nEndRec, using the same styles and widths as the other runs.
                         If i = nEndRec Then
 
-                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afPriceIndicator, anBackgroundColor, manLineStyle(2), manLineWidth(2))
-                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afBackgPriceSeries, anBackgroundLineColor, manLineStyle(2), manLineWidth(2))
-                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afFrontPriceSeries, anBackgroundLineColor, manLineStyle(2), manLineWidth(2))
+                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afPriceIndicator, anBackgroundColor, manLineStyle(0), manLineWidth(0))
+                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afBackgPriceSeries, anBackgroundLineColor, manLineStyle(1), manLineWidth(1))
+                            oPlot.PlotPriceIndicatorWithColors(nPlotBegin, i, afFrontPriceSeries, anBackgroundLineColor, manLineStyle(1), manLineWidth(1))
                         End If
                     End If
                 End If
