@@ -44,8 +44,8 @@ Public Module modCommon
                 Dim nQuarter As Integer
 
                 ' A negative nStartRec selects backward mode, and its absolute value is the record
-                ' that fixes the quarter. Callers scanning backwards from the last bar pass -1 or
-                ' a negated record. Callers scanning forwards pass the record as is.
+                ' that fixes the quarter. Callers scanning backwards from the last bar pass a
+                ' negated record. Callers scanning forwards pass the record as is.
                 If nStartRec < 0 Then bFirstQuarter = True
                 ' Maps a month to a 0-based quarter index into anQuarterStartMonth. Dividing by
                 ' 3.1 rather than 3 keeps month 3 in quarter 0: 3/3.1 = 0.97 gives 0, 4/3.1 = 1.29
@@ -114,7 +114,7 @@ Public Module modCommon
             For nLoop = nEndRecs - 1 To 1 Step -1
                 nStartRec = nLoop
                 nNumRecsFeeble = nEndRecs - nStartRec
-                If BoundaryCrossed(adDate, nLoop, oDP.Periodicity, nBoundary, -1) Then Exit For
+                If BoundaryCrossed(adDate, nLoop, oDP.Periodicity, nBoundary, -nEndRecs) Then Exit For
             Next
         Else
             nLookbackFeeble = 0
@@ -191,10 +191,10 @@ Public Module modCommon
             ReDim anLineWidth(nNumLevels - 1)
         End If
 
-        ' Once the last slot is reached, the X and Y coordinates shift down one place, the oldest
+        ' Once every slot is filled, the X and Y coordinates shift down one place, the oldest
         ' segment drops out, and the new one goes into the last slot. This keeps the most recent
         ' nNumLevels - 1 segments plus the new one.
-        If nLineIndex >= nNumLevels - 1 Then
+        If nLineIndex >= nNumLevels Then
             nIndex = nNumLevels - 1
             For nLoop = 1 To nIndex
                 afX(nLoop - 1, 0) = afX(nLoop, 0)
@@ -383,7 +383,8 @@ Public Module modCommon
         Dim nSignalCount As Integer
         Dim nSignalRec As Integer
 
-        ' Capacity starts at 11 entries and grows to 21 when the tenth signal is stored.
+        ' Capacity starts at 11 entries, grows to 21 when the tenth signal is stored, and keeps
+        ' doubling as it fills.
         ReDim anARMRec(10)
         ReDim anSignalRec(10)
         ReDim afTrigger(10)
@@ -435,12 +436,12 @@ Public Module modCommon
                         afCushionValue(nSignalCount) = fCushion
                         nSignalCount += 1
 
-                        If nSignalCount = 10 Then
+                        If nSignalCount >= anARMRec.Length - 1 Then
 
-                            ReDim Preserve anARMRec(20)
-                            ReDim Preserve anSignalRec(20)
-                            ReDim Preserve afTrigger(20)
-                            ReDim Preserve afCushionValue(20)
+                            ReDim Preserve anARMRec(2 * nSignalCount)
+                            ReDim Preserve anSignalRec(2 * nSignalCount)
+                            ReDim Preserve afTrigger(2 * nSignalCount)
+                            ReDim Preserve afCushionValue(2 * nSignalCount)
                         End If
 
                         ' Scanning resumes on the bar after the signal, so signals never overlap.
@@ -455,9 +456,9 @@ Public Module modCommon
             Return (False)
         End If
 
-        ' With fewer than 10 signals, the arrays are trimmed so that their length equals the
+        ' With unused slots left, the arrays are trimmed so that their length equals the
         ' signal count. Callers loop over anARMRec.Length.
-        If nSignalCount < 10 Then
+        If nSignalCount < anARMRec.Length Then
             ReDim Preserve anARMRec(nSignalCount - 1)
             ReDim Preserve anSignalRec(nSignalCount - 1)
             ReDim Preserve afTrigger(nSignalCount - 1)
