@@ -104,7 +104,7 @@ Friend Class CARM2KB
 				' stream stays aligned on the next field.
 				For nNdxAct = 0 To MAXNUM_ACT_FACTORS - 1
 
-					If nNdxAct < Key.GetLength(0) - 1 Then
+					If nNdxAct < Key.GetLength(0) Then
 
 						' The key ends at its first NUL, and nAct is cut to the same length. A key
 						' whose first char is NUL becomes empty, and FetchRecord never matches an
@@ -1242,7 +1242,7 @@ Friend Class CARM2KB
 					Else
 
 						oCalcKey.KeyString(nNdxFac) = CalcBucket _
-								(46, fPeriodVal)
+								(nNdxFac, fPeriodVal)
 
 						oCalcKey.KeyValue(nNdxFac) = fPeriodVal
 
