@@ -293,12 +293,14 @@ Friend Class CARM2R3
         If Signal = "L"c AndAlso (adblGain(0) > 0 And adblGain(1) < 0) Then
             skbNetInfo = "1 network: Gain=" & Format(adblGain(0), "0.00") & vbNewLine
             NetworkAnalysis.skbInfo = NetworkAnalysis.skbInfo & skbNetInfo
+            NetworkAnalysis.fGMean = CSng(NetworkAnalysis.fGMean + adblGain(0))
             NetworkAnalysis.nGHits = NetworkAnalysis.nGHits + 1S
         End If
 
         If Signal = "S" AndAlso (adblGain(0) < 0 And adblGain(1) > 0) Then
             skbNetInfo = "2 network: Gain=" & Format(adblGain(1), "0.00") & vbNewLine
             NetworkAnalysis.skbInfo = NetworkAnalysis.skbInfo & skbNetInfo
+            NetworkAnalysis.fGMean = CSng(NetworkAnalysis.fGMean + adblGain(1))
             NetworkAnalysis.nGHits = NetworkAnalysis.nGHits + 1S
         End If
 
