@@ -612,6 +612,7 @@ Implements IDisposable, ISerializable
       lStkRec = oTrack.anRec(lTrack)
       ' Voted signals outside the requested range are ignored.
       If lStartRec <= lStkRec And lStkRec <= lEndRec Then
+        arm2outputup = Nothing
         ' The last four arguments land in AnalyzeDay as anARMRec, anARMSig, anARMScore and
         ' kboutput. So anSysStartEndRec collects the kept records, alPivotPoints collects their
         ' voted signals, and anSysBars collects the scores by record.
