@@ -384,7 +384,7 @@ Imports System.Windows.Forms
    ''' </summary>
    Public Overrides Sub DeleteSettings(ByVal sPath As String)
       Dim sERROR_LOCATION As String = ""
-      Dim oADOConn As CADOConnection
+      Dim oADOConn As CADOConnection = Nothing
 
       Try
          'OVERRIDE
@@ -412,9 +412,10 @@ Imports System.Windows.Forms
          End If
 
          oADOConn.Close()
-         oADOConn.Dispose()
       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+      Finally
+         If oADOConn IsNot Nothing Then oADOConn.Dispose()
       End Try
    End Sub
 
@@ -956,12 +957,12 @@ ErrorHandler:
 
       Call modOTError.Log("CBlockAdvisorFiltering mnVoteMethod" & CInt(mnVoteMethod))
       Call modOTError.Log("CBlockAdvisorFiltering nScore" & CInt(nScore))
-      Call modOTError.Log("CBlockAdvisorFiltering abAdvRatings(nScore)" & abAdvRatings(nScore))
+      If abAdvRatings IsNot Nothing Then Call modOTError.Log("CBlockAdvisorFiltering abAdvRatings(nScore)" & abAdvRatings(nScore))
       Call modOTError.Log("CBlockAdvisorFiltering bForceOptimize" & bOptimizeAdvisor)
       Call modOTError.Log("CBlockAdvisorFiltering tStats.nAdvCutoff" & CInt(tStats.nAdvCutoff))
       Call modOTError.Log("CBlockAdvisorFiltering bDirty" & bDirty)
       Call modOTError.Log("CBlockAdvisorFiltering tSettings" & tSettings.bOptimized)
-      Call modOTError.Log("CBlockAdvisorFiltering atData" & aData.Length)
+      If aData IsNot Nothing Then Call modOTError.Log("CBlockAdvisorFiltering atData" & aData.Length)
    End Sub
 
    ''' <summary>
