@@ -439,9 +439,10 @@ Imports OleDb
 
             If bOK Then
                 oVote.GetValuesFromUI(frmBlock.ctlBlockVoting1)
-                ' No SynchronizeVoteProperties call follows, so a tolerance edited in the voting
-                ' control reaches the ARM2R2 block only at the next load, save or deserialization.
+                ' SynchronizeVoteProperties follows, so a tolerance edited in the voting control
+                ' reaches the ARM2R2 block at once.
                 oARM2R2.GetValuesFromUI(frmBlock.ctlBlockARM2R21)
+                SynchronizeVoteProperties()
             End If
 
             frmBlock.Dispose()
@@ -638,6 +639,7 @@ Imports OleDb
         CType(moARM2R2, CBlockARM2R2).SetupVoteProbe(oAProbe, oDP, dBTEndDate, oSignals, oSymbol, nRec, nSignal)
 
         oFrm.ShowDialog()
+        oFrm.Dispose()
 
     End Sub
 
