@@ -353,6 +353,7 @@ Imports OleDb
             If bReturn Then
                 oVote.GetValuesFromUI(frm.ctlBlockVoting1)
                 oARM2R3.GetValuesFromUI(frm.ctlBlockARM2R31)
+                SynchronizeVoteProperties()
             End If
             ' The ARM2R3 control is terminated before the form is disposed, on both the OK and the
             ' Cancel path.
@@ -494,6 +495,7 @@ Imports OleDb
         oARM2R3.SetupVoteProbe(ctlARM2R3Probe, oSignals, dBTEndDate, oDP, nRec, oSymbol, nOption)
 
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
 End Class
