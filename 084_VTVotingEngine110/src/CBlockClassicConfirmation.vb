@@ -546,6 +546,7 @@ Public Class CBlockClassicConfirmation
                     ' records and some system enabled)". An empty provider with no systems enabled
                     ' carries on to the next steps.
                     If oMyDP Is Nothing OrElse oMyDP.NumRec = 0 AndAlso moSystems.HasSystemsEnabled Then
+                        oMySymbol.Dispose()
                         oSignals.ClearTracks(nPeriodicity, nCompression)
                         oSignals.SetVoteLine(nPeriodicity, nCompression, 0, 0, Nothing, Nothing, Nothing, Nothing)
                         Exit Sub
@@ -562,6 +563,7 @@ Public Class CBlockClassicConfirmation
 
 
                     If oMyResult Is Nothing Then
+                        oMySymbol.Dispose()
                         Exit Sub
                     End If
 
@@ -581,9 +583,10 @@ Public Class CBlockClassicConfirmation
 
                 If Not PrepareAlignedSignals(moSystems.Timeframe, _
                         oMyDP, nPeriodicity, _
-                        nCompression, oSignals, bOptimize, _
+                        nCompression, oSignals, bMyOptimize, _
                         tSettingsEx, oMySymbol, oMyResult) Then
                     oSignals.ClearTracks(nPeriodicity, nCompression)
+                    If bSymbolChanged Then oMySymbol.Dispose() : oMyResult.Dispose()
                     Exit Sub
                 End If
 
@@ -602,6 +605,7 @@ Public Class CBlockClassicConfirmation
                     'use new Adjust Timeframe function, that returns a compareed DP!
                     If Not AdjustTimeFrame(oMyDP, mcolTimeframes, moSystems.Timeframe, oPeriodicity, oMyDP) Then
                         oSignals.ClearTracks(nPeriodicity, nCompression)
+                        If bSymbolChanged Then oMySymbol.Dispose() : oMyResult.Dispose()
                         Exit Sub
                     End If
 
@@ -610,6 +614,7 @@ Public Class CBlockClassicConfirmation
                     ' zero records bail out only when moSystems has a system enabled.
                     If oMyDP Is Nothing OrElse oMyDP.NumRec = 0 AndAlso moSystems.HasSystemsEnabled Then
                         oSignals.ClearTracks(nPeriodicity, nCompression)
+                        If bSymbolChanged Then oMySymbol.Dispose() : oMyResult.Dispose()
                         oSignals.SetVoteLine(nPeriodicity, nCompression, 0, 0, Nothing, Nothing, Nothing, Nothing)
                         Exit Sub
                     End If
@@ -697,7 +702,7 @@ Public Class CBlockClassicConfirmation
             ByVal oDP As CDP, ByVal nPeriodicity As enuPeriodicity, _
             ByVal nCompression As Short, ByVal oSignals As CVotingSignalsBase, _
             ByVal bOptimize As Boolean, _
-            ByVal tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, _
+            ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, _
             ByVal oResult As CVotingResultBase) As Boolean
 
         Dim anVoteRecNum() As Integer
@@ -752,7 +757,7 @@ Public Class CBlockClassicConfirmation
     Private Sub CreateAlignedSignals(ByVal oDP As CDP, ByVal oSignals As CVotingSignalsBase, _
                                      ByVal dAlignToDate As Date, ByVal oAlignPeriod As VelnoMex.CPeriod, _
                                      ByVal bOptimize As Boolean, _
-                                     ByVal tSettings As TypeAnalyzeSettings, _
+                                     ByRef tSettings As TypeAnalyzeSettings, _
                                      ByVal oSymbol As INSSymbol, _
                                      ByVal oResult As CVotingResultBase)
         Dim nAlignToIndex As Integer
@@ -901,6 +906,7 @@ Public Class CBlockClassicConfirmation
         If nRec - nStartRec >= 0 Then
             frmP.ShowDialog()
         End If
+        frmP.Dispose()
 
     End Sub
 End Class
