@@ -352,6 +352,7 @@ Imports VelnoMex
       If bSaved Then
         oVote.GetValuesFromUI(frmSettings.ctlBlockVoting1)
         oAdvisorFilter.GetValuesFromUI(frmSettings.ctlAdvisorFiltering1)
+        SynchronizeVoteProperties()
       End If
 
       ' Disposed only after GetValuesFromUI, because that call reads the form's controls.
@@ -507,6 +508,7 @@ Imports VelnoMex
     CType(moVote, CBlockVoting).SetupVoteProbe(ctlVotingProbe, oSignals, oDP, nRec, enSigSign)
     CType(moAdvisorFilter, CBlockAdvisorFiltering).SetupVoteProbe(ctlOTBlockProbe, oSignals, oResult, oDP, nRec, tSettings)
     frmProbe.ShowDialog()
+    frmProbe.Dispose()
   End Sub
 
   ''' <summary>
