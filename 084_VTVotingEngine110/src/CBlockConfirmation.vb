@@ -314,13 +314,16 @@ Imports VelnoMex
         & "Persist Security Info=False;Data Source=" & sPath
       oADOConn = New CADOConnection(sDriver)
       oADOConn.Open()
-      If oADOConn.TableExists(msUniqueID) = True Then
-        ' The settings are a table named by the unique ID in a Jet database; any closing bracket
-        ' is doubled so the name stays one bracketed identifier.
-        oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
-      End If
-      oADOConn.Close()
-      oADOConn.Dispose()
+      Try
+        If oADOConn.TableExists(msUniqueID) = True Then
+          ' The settings are a table named by the unique ID in a Jet database; any closing bracket
+          ' is doubled so the name stays one bracketed identifier.
+          oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
+        End If
+      Finally
+        oADOConn.Close()
+        oADOConn.Dispose()
+      End Try
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
     End Try
@@ -857,11 +860,11 @@ Imports VelnoMex
           ' The share must both beat the opposite direction and reach the threshold. Example: with
           ' 5 slots, 3 longs and 1 short, the long share is 0.6 against 0.2, which passes the
           ' default 0.6.
-          If nPctLong > nPctShort And nPctLong >= fPercent Then
+          If nPctLong > nPctShort And CSng(nPctLong) >= fPercent Then
             Return True
           End If
         ElseIf nSigSign = enuSigSign.enuShort Then
-          If nPctShort > nPctLong And nPctShort >= fPercent Then
+          If nPctShort > nPctLong And CSng(nPctShort) >= fPercent Then
             Return True
           End If
         End If
