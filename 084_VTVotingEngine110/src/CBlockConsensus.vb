@@ -626,9 +626,10 @@ Partial Public Class CBlockConsensus
         Const sPROCEDURE As String = "LoadSettings"
         Dim sNativeStack As String = String.Empty
 
+        Dim oConn As CADOConnection
+
         Try
             Dim sStrategyName As String
-            Dim oConn As CADOConnection
             Dim oIni As CIni
 
             If oDB Is Nothing Or oADOConn Is Nothing Then
@@ -724,6 +725,12 @@ Partial Public Class CBlockConsensus
             mbDirty = False
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
+        Finally
+            If oConn IsNot Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+                oConn = Nothing
+            End If
         End Try
     End Sub
 
@@ -784,6 +791,7 @@ Partial Public Class CBlockConsensus
                 oConnIN.Update(oTable, sSQL)
                 oTable.Dispose()
                 oTable = Nothing
+                oConnIN.Dispose()
 
                 'Update existance on disk:
                 If msStrategyPath IsNot Nothing AndAlso msStrategyPath.Length > 0 Then
@@ -1056,17 +1064,20 @@ Partial Public Class CBlockConsensus
             Dim sStrategyName As String
 
             oConn.Open()
-            If oConn.TableExists(msUniqueID & INPUTS_TABLE) = True Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Variables]")
-            End If
-            If oConn.TableExists(Me.msUniqueID & SYSTEMPARAMS_TABLE) = True Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_SystemParams]")
-            End If
-            If oConn.TableExists(Me.msUniqueID) = True Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-            End If
-            oConn.Close()
-            oConn.Dispose()
+            Try
+                If oConn.TableExists(msUniqueID & INPUTS_TABLE) = True Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Variables]")
+                End If
+                If oConn.TableExists(Me.msUniqueID & SYSTEMPARAMS_TABLE) = True Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_SystemParams]")
+                End If
+                If oConn.TableExists(Me.msUniqueID) = True Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+                End If
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
             oConn = Nothing
             VTConsensusMatrixSolver110.CMatrix.DeleteResults(sPath, msUniqueID, False)
 
@@ -1151,13 +1162,14 @@ Partial Public Class CBlockConsensus
     Public Overrides Sub SetBlocks(ByVal sBaseStrategy As String, ByVal asBaseUniqueID() As String, ByVal asStrategy() As String, ByVal asUniqueID() As String, ByVal nIndex As Integer, ByVal bSaveSettings As Boolean)
         Const sPROCEDURE As String = "SetBlocks"
         Dim sNativeStack As String = String.Empty
+        Dim sUniqueID As String
+        Dim sPath As String
+        Dim bRestore As Boolean
 
         Try
             Dim sStrategyName As String
             Dim sConsensusID As String
             Dim sTestPath As String
-            Dim sUniqueID As String
-            Dim sPath As String
             Dim oConn As CADOConnection
             Dim oIni As CIni
 
@@ -1181,6 +1193,7 @@ Partial Public Class CBlockConsensus
             'Load matrices into the block:
             sUniqueID = msUniqueID
             sPath = msStrategyPath
+            bRestore = True
             ' The swap must come before LoadInputs and the CIni below, which read msUniqueID and
             ' msStrategyPath.
             msUniqueID = sConsensusID
@@ -1210,7 +1223,7 @@ Partial Public Class CBlockConsensus
 
             ' msVBARootName still belongs to this block, so this removes its own scripts before
             ' new ones are written.
-            CStrategyManager.DeleteScriptsOfThisBlock(sStrategyName, msVBARootName)
+            CStrategyManager.DeleteScriptsOfThisBlock(sBaseStrategy, msVBARootName)
 
             oIni = New CIni(sTestPath, msUniqueID, "", Nothing)
             ApplySettings(oIni, False)
@@ -1267,6 +1280,11 @@ Partial Public Class CBlockConsensus
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
+        Finally
+            If bRestore Then
+                msUniqueID = sUniqueID
+                msStrategyPath = sPath
+            End If
         End Try
     End Sub
 
@@ -1460,9 +1478,9 @@ Partial Public Class CBlockConsensus
                     Call PerformDataCollection(oDP, lStartRec, lNumRec, tSettings, oSymbol, oResult, oSignals)
                 Case enuNeuralNetworkPass.enuCollectDataFinalize
                     mbDataCollectionComplete = True
-                    ' Seconds is only the seconds component (0..59), not the total elapsed time; a
-                    ' 90 second collection logs 30.
-                    Log(TL("Data collection complete: %1 sec.", (Now.Subtract(dStartOfCalc).Seconds)))
+                    ' The total elapsed time is logged in whole seconds; a 90 second collection
+                    ' logs 90.
+                    Log(TL("Data collection complete: %1 sec.", CInt(Now.Subtract(dStartOfCalc).TotalSeconds)))
                 Case enuNeuralNetworkPass.enuTrain
                     Call Train()
                 Case enuNeuralNetworkPass.enuAnalyze
