@@ -1717,6 +1717,7 @@ Partial Public Class CBlockConsensus
                 oConn.Close()
             End If
         End If
+        oConn.Dispose()
     End Sub
 
     ''' <summary>
