@@ -77,8 +77,8 @@ Partial Public Class CBlockFilter
             oToFilter.bEnabled = oFromFilter.bEnabled
             oToFilter.bOptimize = oFromFilter.bOptimize
             If bWithVBADelegate Then
-                If Not oFromFilter.oLongVBAFunc Is Nothing Then oFromFilter.oLongVBAFunc.Dispose()
-                If Not oFromFilter.oShortVBAFunc Is Nothing Then oFromFilter.oShortVBAFunc.Dispose()
+                If Not oToFilter.oLongVBAFunc Is Nothing AndAlso oToFilter.oLongVBAFunc IsNot oFromFilter.oLongVBAFunc Then oToFilter.oLongVBAFunc.Dispose()
+                If Not oToFilter.oShortVBAFunc Is Nothing AndAlso oToFilter.oShortVBAFunc IsNot oFromFilter.oShortVBAFunc Then oToFilter.oShortVBAFunc.Dispose()
                 oToFilter.oLongVBAFunc = oFromFilter.oLongVBAFunc
                 oToFilter.oShortVBAFunc = oFromFilter.oShortVBAFunc
             End If
@@ -262,7 +262,7 @@ Partial Public Class CBlockFilter
                 If Len(msSymbol) > 0 Then
                     sCurrentTf = ", "
                 End If
-                sCurrentTf = sCurrentTf & TL("Current %1", CType(IIf(mnTimeframe > 0, " +", " -"), String) & mnTimeframe.ToString)
+                sCurrentTf = sCurrentTf & TL("Current %1", CType(IIf(mnTimeframe > 0, " +", " -"), String) & Math.Abs(mnTimeframe).ToString)
             End If
 
             sName = sName & ControlChars.NewLine & msSymbol & sCurrentTf
@@ -427,6 +427,7 @@ Partial Public Class CBlockFilter
             End If
 
 
+            Try
             ' A connection supplied by the caller may already be open; only a closed one is
             ' opened here.
             If oConn.State = ConnectionState.Closed Then oConn.Open()
@@ -452,6 +453,8 @@ Partial Public Class CBlockFilter
                 oIni.SaveData("General", "SettingsDate", mdSettingsDate)
             End If
 
+            mbDirty = False
+            Finally
             'Close the database
             oConn.Close()
 
@@ -459,9 +462,8 @@ Partial Public Class CBlockFilter
             oConn.Dispose()
             oConn = Nothing
 
-            mbDirty = False
-
             oIni.Dispose()
+            End Try
 
             'Exception Trapping
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sFn)
@@ -662,30 +664,31 @@ Partial Public Class CBlockFilter
 
             ' Open connection
             oConn.Open()
+            Try
+                'Filters table
+                If oConn.TableExists(msUniqueID & "_Filters06") Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Filters06]")
+                End If
+                'Parameters table
+                If oConn.TableExists(msUniqueID & "_Parameters06") Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters06]")
+                End If
+                'Conditions table
+                If oConn.TableExists(msUniqueID & "_Conditions06") Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Conditions06]")
+                End If
 
-            'Filters table
-            If oConn.TableExists(msUniqueID & "_Filters06") Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Filters06]")
-            End If
-            'Parameters table
-            If oConn.TableExists(msUniqueID & "_Parameters06") Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters06]")
-            End If
-            'Conditions table
-            If oConn.TableExists(msUniqueID & "_Conditions06") Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Conditions06]")
-            End If
+                'Prior versions (2005R1 through 2004 R1) had just one table per block
+                If oConn.TableExists(msUniqueID) Then
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+                End If
+            Finally
+                'Close connection
+                oConn.Close()
 
-            'Prior versions (2005R1 through 2004 R1) had just one table per block
-            If oConn.TableExists(msUniqueID) Then
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-            End If
-
-            'Close connection
-            oConn.Close()
-
-            'Clean up
-            oConn.Dispose()
+                'Clean up
+                oConn.Dispose()
+            End Try
 
             'Delete compiled script objects
             sRoot = Path.GetFileNameWithoutExtension(sPath)
@@ -925,6 +928,7 @@ Partial Public Class CBlockFilter
             ' writes new ones named from sBaseStrategy.
             CStrategyManager.DeleteScriptsOfThisBlock(sBaseStrategy, CIDE.ScriptNameFix(NameRoot(sBaseStrategy)))
             msUniqueID = sSelMemberUniqueID
+            Try
 
             'Filters table
             LoadFilters(oConn)
@@ -936,9 +940,11 @@ Partial Public Class CBlockFilter
             ApplySettings(oIni, sBaseStrategy)
             oIni.Dispose()
 
+            Finally
             'Restore the uniqueID of the overall block to allow
             'us to save the base strategy settings if need be.
             msUniqueID = sBaseUniqueId
+            End Try
             If bSaveSettings Then
                 'Save the settings on the selected strategy
                 sPath = AppPath & "\Strategies\" & sBaseStrategy & ".ots"
@@ -1279,8 +1285,8 @@ Partial Public Class CBlockFilter
                     For Each tFilterInfo In mcolFilters
                         If Not sFilterName Is Nothing AndAlso sFilterName.Length > 0 AndAlso _
                             tFilterInfo.bEnabled AndAlso _
-                            InStr(tFilterInfo.sLongCondition, sFilterName & "(", CompareMethod.Text) > 0 _
-                            OrElse InStr(tFilterInfo.sShortCondition, sFilterName & "(", CompareMethod.Text) > 0 Then
+                            (InStr(tFilterInfo.sLongCondition, sFilterName & "(", CompareMethod.Text) > 0 _
+                            OrElse InStr(tFilterInfo.sShortCondition, sFilterName & "(", CompareMethod.Text) > 0) Then
                             Compile()
                             Exit For
                         End If
@@ -1316,11 +1322,12 @@ Partial Public Class CBlockFilter
 
                 For nIndex = 0 To asProgID.Length - 1
                     If CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuFilter OrElse CType(anType.GetValue(nIndex), enumVBAScriptType) = enumVBAScriptType.enuTradePlans Then
+                        sFilterName = Nothing
                         If CStr(asProgID.GetValue(nIndex)).IndexOf(".") <> -1 Then sFilterName = CStr(asProgID.GetValue(nIndex)).Substring(CStr(asProgID.GetValue(nIndex)).IndexOf(".") + 1)
                         For Each tFilterInfo In mcolFilters
                             If Not sFilterName Is Nothing AndAlso sFilterName.Length > 0 AndAlso tFilterInfo.bEnabled AndAlso _
-                                InStr(tFilterInfo.sLongCondition, sFilterName & "(", CompareMethod.Text) > 0 _
-                                OrElse InStr(tFilterInfo.sShortCondition, sFilterName & "(", CompareMethod.Text) > 0 Then
+                                (InStr(tFilterInfo.sLongCondition, sFilterName & "(", CompareMethod.Text) > 0 _
+                                OrElse InStr(tFilterInfo.sShortCondition, sFilterName & "(", CompareMethod.Text) > 0) Then
                                 Compile()
                                 Exit Sub
                             End If
@@ -3079,7 +3086,7 @@ ErrTrap:
     ''' filters get no script.
     ''' </summary>
     Friend Function SaveAndCompile(ByVal sStrategy As String) As Boolean
-        CleanPartCollection(NameRoot(msStrategyPath))
+        CleanPartCollection(Path.GetFileNameWithoutExtension(msStrategyPath) & "_" & msUniqueID)
         CStrategyManager.DeleteScriptsOfThisBlock(sStrategy, CIDE.ScriptNameFix(NameRoot(msStrategyPath)))
 
         Dim sErrors As String
@@ -3334,6 +3341,7 @@ ErrTrap:
                     Else
                         nCounter = nCounter + 1
                         asNew(nIndex) = asParamName(nCounter)
+                        nCounter = nCounter + 1
                     End If
                 Next
                 asParamName = asNew
@@ -3357,13 +3365,11 @@ ErrTrap:
         asNoProper = New String() {"close", "open", "High", "low", "Volume"}
         If asNames Is Nothing Then
             For nFor = 0 To asNoProper.Length - 1
-                If Not StrComp(sLongName, asNoProper(nFor), CompareMethod.Text) = 0 Then
-                    'Must add the bracket
-                    sLongName = sLongName & "()"
-                    sShortName = sShortName & "()"
-                    Exit Sub
-                End If
+                If StrComp(sLongName, asNoProper(nFor), CompareMethod.Text) = 0 Then Exit Sub
             Next
+            'Must add the bracket
+            sLongName = sLongName & "()"
+            sShortName = sShortName & "()"
         Else
             For nIndex = 0 To asNames.Length - 1
                 sName = sName & asNames(nIndex).Trim & ", "
@@ -3738,7 +3744,7 @@ ErrTrap:
             Dim nIndex As Integer
             Dim nCounter As Integer
             Dim sPath As String
-            For nIndex = 0 To gcolAllfiltersPath.Count - 1
+            For nIndex = gcolAllfiltersPath.Count - 1 To 0 Step -1
                 sPath = CType(gcolAllfiltersPath.GetByIndex(nIndex), String)
 
                 If InStr(sPath, "_" & sNameRoot & "_", CompareMethod.Text) > 0 Then
@@ -3747,6 +3753,7 @@ ErrTrap:
                         If InStr(sPath, tErrors(nCounter).sName, CompareMethod.Text) > 0 Then
                             'Then delete from path.
                             gcolAllfiltersPath.RemoveAt(nIndex)
+                            Exit For
                         End If
                     Next nCounter
                 End If
