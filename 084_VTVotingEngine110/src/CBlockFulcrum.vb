@@ -82,9 +82,13 @@ Partial Public Class CBlockFulcrum
     msPositionShort = DirectCast(oData.GetValue("msPositionShort", GetType(String)), String)
     'add base settings
     Dim oIni As CIni = DirectCast(oData.GetValue("oIni", GetType(CIni)), CIni)
-    ' From the INI, only the entry type and settings date are applied here. The date is then
-    ' replaced with Now.
+    ' From the INI, the entry type, settings date, account, quantity, adjust-position and
+    ' respect-direction settings are applied here. The date is then replaced with Now.
     ApplySettings(oIni)
+    moFulcrum.AccountName = oIni.LoadData("Settings", "AccountName", "Default")
+    moFulcrum.InitialQuantity = oIni.LoadData("Settings", "InitialQuantity", 100)
+    moFulcrum.AdjustPosition = oIni.LoadData("Settings", "AdjustPosition", False)
+    moFulcrum.RespectSignalDirection = oIni.LoadData("Settings", "RespectDirection", False)
     ' The block is marked dirty so the next save writes the deserialized state.
     mbDirty = True
     mdSettingsDate = Now
@@ -262,8 +266,9 @@ Partial Public Class CBlockFulcrum
 
   Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As Database, ByVal oADOConn As OleDbConnection)
     Dim sNativeStack As String = String.Empty
+    Dim oADOSysConn As CADOConnection = Nothing, oIni As CIni = Nothing
     Try
-      Dim oADOSysConn As CADOConnection, oIni As CIni, sVBARootName As String, sTradePlanName As String
+      Dim sVBARootName As String, sTradePlanName As String
 
       ' The database is used only when both oDB and oADOConn are given. Otherwise the path
       ' argument is used.
@@ -318,14 +323,17 @@ Partial Public Class CBlockFulcrum
 
       moTradePlanMgr.UpdateSDKCollections()
 
-      oIni.Dispose()
-      oADOSysConn.Close()
-      oADOSysConn.Dispose()
-      oADOSysConn = Nothing
       ' A fresh load is not dirty, even though the date may have just been stamped.
       mbDirty = False
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+    Finally
+      If oIni IsNot Nothing Then oIni.Dispose()
+      If oADOSysConn IsNot Nothing Then
+        If oADOSysConn.State <> ConnectionState.Closed Then oADOSysConn.Close()
+        oADOSysConn.Dispose()
+        oADOSysConn = Nothing
+      End If
     End Try
   End Sub
 
@@ -337,9 +345,10 @@ Partial Public Class CBlockFulcrum
 
   Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
     Dim sNativeStack As String = String.Empty
+    Dim oADOSysConn As CADOConnection = Nothing, oIni As CIni = Nothing
     Try
-      Dim oADOSysConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
-      Dim oIni As New CIni(sPath, msUniqueID)
+      oADOSysConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
+      oIni = New CIni(sPath, msUniqueID)
 
       goProcess.ProcessMajor = TL("Saving: %1: %2", System.IO.Path.GetFileNameWithoutExtension(sPath), msUniqueID)
       ' A dirty block gets a new date before SaveINISettings writes it.
@@ -364,11 +373,15 @@ Partial Public Class CBlockFulcrum
         ApplySettings(oIni)
       End If
 
-      oIni.Dispose()
       mbDirty = False
-      oADOSysConn.Dispose()
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+    Finally
+      If oIni IsNot Nothing Then oIni.Dispose()
+      If oADOSysConn IsNot Nothing Then
+        If oADOSysConn.State <> ConnectionState.Closed Then oADOSysConn.Close()
+        oADOSysConn.Dispose()
+      End If
     End Try
   End Sub
 
@@ -475,19 +488,20 @@ Partial Public Class CBlockFulcrum
       Dim oADOSysConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
 
       oADOSysConn.Open()
+      Try
+        If oADOSysConn.TableExists(msUniqueID & "_TradePlans") Then
+          ' A "]" in the ID is doubled to escape it inside a bracketed Jet name. For example,
+          ' "A]B" becomes "[A]]B_TradePlans]".
+          oADOSysConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "_TradePlans]")
+        End If
 
-      If oADOSysConn.TableExists(msUniqueID & "_TradePlans") Then
-        ' A "]" in the ID is doubled to escape it inside a bracketed Jet name. For example,
-        ' "A]B" becomes "[A]]B_TradePlans]".
-        oADOSysConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "_TradePlans]")
-      End If
-
-      If oADOSysConn.TableExists(msUniqueID & "_Data") Then
-        oADOSysConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "_Data]")
-      End If
-
-      oADOSysConn.Close()
-      oADOSysConn.Dispose()
+        If oADOSysConn.TableExists(msUniqueID & "_Data") Then
+          oADOSysConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "_Data]")
+        End If
+      Finally
+        oADOSysConn.Close()
+        oADOSysConn.Dispose()
+      End Try
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     End Try
@@ -576,10 +590,10 @@ Partial Public Class CBlockFulcrum
 
   Public Overrides Sub SetBlocks(ByVal sBaseStrategy As String, ByVal asBaseUniqueID() As String, ByVal asStrategy() As String, ByVal asUniqueID() As String, ByVal nIndex As Integer, ByVal bSaveSettings As Boolean)
     Dim sNativeStack As String = String.Empty
+    Dim sSaveUniqueID As String = msUniqueID
     Try
       Dim sStrategy As String, sStrategyPath As String, oADOSysConn As CADOConnection, sUniqueID As String
       Dim oIni As CIni, sScriptName As String
-      Dim sSaveUniqueID As String
 
       ' Without a strategy list, the block is copied from the base strategy itself.
       If asStrategy Is Nothing Then
@@ -626,6 +640,8 @@ Partial Public Class CBlockFulcrum
       End If
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+    Finally
+      msUniqueID = sSaveUniqueID
     End Try
   End Sub
 #End Region
