@@ -274,6 +274,7 @@ Public Class CBlockNSP33
 
         mbDirty = (bdirty <> mbNSPFilter)
       End If
+      oForm.Dispose()
 
       ' Returns False on every path, including after OK. A change is reported only through
       ' mbDirty.
