@@ -569,7 +569,7 @@ Public MustInherit Class CBlockNSPBase
             ' After disposal moStrategy is Nothing. The members that check for Nothing then do
             ' nothing, and LoadSettings creates a new CStrategyMain.
             oDispose = CType(moStrategy, IDisposable)
-            oDispose.Dispose()
+            If Not oDispose Is Nothing Then oDispose.Dispose()
             moStrategy = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
