@@ -50,8 +50,8 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
       oToFilter.bEnabled = oFromFilter.bEnabled
       oToFilter.bOptimize = oFromFilter.bOptimize
       If bWithVBADelegate = True Then
-        If oFromFilter.oLongVBAFunc Is Nothing = False Then oFromFilter.oLongVBAFunc.Dispose()
-        If oFromFilter.oShortVBAFunc Is Nothing = False Then oFromFilter.oShortVBAFunc.Dispose()
+        If oToFilter.oLongVBAFunc Is Nothing = False AndAlso oToFilter.oLongVBAFunc IsNot oFromFilter.oLongVBAFunc Then oToFilter.oLongVBAFunc.Dispose()
+        If oToFilter.oShortVBAFunc Is Nothing = False AndAlso oToFilter.oShortVBAFunc IsNot oFromFilter.oShortVBAFunc Then oToFilter.oShortVBAFunc.Dispose()
         oToFilter.oLongVBAFunc = oFromFilter.oLongVBAFunc
         oToFilter.oShortVBAFunc = oFromFilter.oShortVBAFunc
       End If
@@ -474,13 +474,15 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
     Try
       Dim oADO As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
       oADO.Open()
-      ' A missing table is not an error, and nothing is dropped.
-      If oADO.TableExists(msUniqueID) = True Then
-        oADO.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-      End If
-
-      oADO.Close()
-      oADO.Dispose()
+      Try
+        ' A missing table is not an error, and nothing is dropped.
+        If oADO.TableExists(msUniqueID) = True Then
+          oADO.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+        End If
+      Finally
+        oADO.Close()
+        oADO.Dispose()
+      End Try
 
     Catch Ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
       LogError(Ex, Err.Number, Err.Description, Ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -856,8 +858,8 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
 
               If bPivot = True Then
 
-                fPivotLow = pivotsHigh(nDevAvgLength)
-                fPivotHigh = pivotsLow(nDevAvgLength)
+                fPivotLow = pivotsLow(nDevAvgLength)
+                fPivotHigh = pivotsHigh(nDevAvgLength)
                 bPivot = False
 
               End If
@@ -1019,6 +1021,7 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
 
                   oIndi.indInitializeWTPivots(afHigh, afLow, afClose, HighBarIndex, HighSwingRetraceIndex, LowSwingRetraceIndex, PivotIndexHigh, pivotsHigh, PivotIndexLow, pivotsLow, bPivot, DevAvgLength, BeginVotesRec)
 
+                  logicSignal = 0
                   lRec = 0
                   ' Current-period bars dated before higher-timeframe bar BeginVotesRec + 1 get
                   ' no trend state from the mapping loop below, so they are closed for both
