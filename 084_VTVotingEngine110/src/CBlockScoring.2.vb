@@ -414,8 +414,11 @@ Partial Public Class CBlockScoring
 
         ' Create table in database
         Conn.Open()
-        Conn.ExecuteNonQuery(sSQL)
-        Conn.Close()
+        Try
+            Conn.ExecuteNonQuery(sSQL)
+        Finally
+            Conn.Close()
+        End Try
 
         Conn = Nothing
 
