@@ -355,20 +355,24 @@ Partial Public Class CBlockScoring
         Dim oConn As VelnoMex.CADOConnection
 
         oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msStrategyPath)
-        oConn.Open()
-        bExists = oConn.TableExists(sTable)
-        oConn.Close()
+        Try
+            oConn.Open()
+            bExists = oConn.TableExists(sTable)
+            oConn.Close()
 
-        If bExists Then
-            ' CountSamples reports 0 for a side that TrainFor excludes. In that case an existing
-            ' table for that side is dropped whatever it holds.
-            CountSamples(bLong, nSamples)
-            If nSamples <= 0 Then
-                oConn.Open()
-                oConn.ExecuteNonQuery("DROP TABLE [" & sTable & "]")
-                oConn.Close()
+            If bExists Then
+                ' CountSamples reports 0 for a side that TrainFor excludes. In that case an existing
+                ' table for that side is dropped whatever it holds.
+                CountSamples(bLong, nSamples)
+                If nSamples <= 0 Then
+                    oConn.Open()
+                    oConn.ExecuteNonQuery("DROP TABLE [" & sTable & "]")
+                    oConn.Close()
+                End If
             End If
-        End If
+        Finally
+            oConn.Dispose()
+        End Try
 
     End Sub
 
@@ -565,7 +569,7 @@ Partial Public Class CBlockScoring
         Dim nSymbol As Integer
         Dim nIndividuals As Integer
         Dim nChromos As Integer
-        Dim oConn As VelnoMex.CADOConnection
+        Dim oConn As VelnoMex.CADOConnection = Nothing
         Dim sSymbolN As String
 
         Try
@@ -655,6 +659,11 @@ Partial Public Class CBlockScoring
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
+        Finally
+            If oConn IsNot Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+            End If
         End Try
 
     End Sub
@@ -715,7 +724,7 @@ Partial Public Class CBlockScoring
             If lNumRec > 0 AndAlso oDP.Date(lNumRec - 1) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(lNumRec - 1)
         Else
             If nTrainStart < oDP.NumRec AndAlso oDP.Date(nTrainStart) < mdTrainDateStart Then mdTrainDateStart = oDP.Date(nTrainStart)
-            If nTrainingLen > 0 AndAlso oDP.Date(nTrainStart + nTrainingLen) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nTrainStart + nTrainingLen)
+            If nTrainingLen > 0 AndAlso oDP.Date(nTrainStart + nTrainingLen - 1) > mdTrainDateEnd Then mdTrainDateEnd = oDP.Date(nTrainStart + nTrainingLen - 1)
         End If
         ' The period boundaries are computed only after the range above has been widened, because
         ' they depend on it.
