@@ -282,6 +282,7 @@ Partial Public Class CBlockScoring
         Dim nSumScore As Single
         Dim nSumTarget As Single
         Dim nCount As Integer
+        Dim bSeeded As Boolean
         Dim dDate As Date
         Dim oNeuralNet As CNeuralNetwork
         Dim nNumInputs As Integer = CountInputs(mcolInputs, bLong)
@@ -313,6 +314,7 @@ Partial Public Class CBlockScoring
             nSumTarget = 0
             nTarget = 0
             nCount = 0
+            bSeeded = False
 
             'Cycle Through Each Individal (in an ARM3 network)
             For nIndividual = 0 To nNumIndividuals - 1
@@ -399,14 +401,15 @@ Partial Public Class CBlockScoring
                                     nSumScore += nTarget
                                     nSumTarget += afPrediction(nRec)
                                 Case enuClusterMethod.enuMinimum
-                                    ' The minimum and maximum methods seed from individual 0 and
-                                    ' then fold in each later individual.
-                                    nSumScore = IIf(nIndividual = 0, nTarget, Math.Min(nSumScore, nTarget))
-                                    nSumTarget = IIf(nIndividual = 0, afPrediction(nRec), Math.Min(nSumTarget, afPrediction(nRec)))
+                                    ' The minimum and maximum methods seed from the first scored
+                                    ' individual and then fold in each later individual.
+                                    nSumScore = IIf(Not bSeeded, nTarget, Math.Min(nSumScore, nTarget))
+                                    nSumTarget = IIf(Not bSeeded, afPrediction(nRec), Math.Min(nSumTarget, afPrediction(nRec)))
                                 Case enuClusterMethod.enuMaximum
-                                    nSumScore = IIf(nIndividual = 0, nTarget, Math.Max(nSumScore, nTarget))
-                                    nSumTarget = IIf(nIndividual = 0, afPrediction(nRec), Math.Max(nSumTarget, afPrediction(nRec)))
+                                    nSumScore = IIf(Not bSeeded, nTarget, Math.Max(nSumScore, nTarget))
+                                    nSumTarget = IIf(Not bSeeded, afPrediction(nRec), Math.Max(nSumTarget, afPrediction(nRec)))
                             End Select
+                            bSeeded = True
                         End If
                     End If
                 End If
@@ -430,7 +433,7 @@ Partial Public Class CBlockScoring
 
             'Save Data
             If mbLogScore Then
-                Call LogScore(bLong, oDP, nRec, nScore, afPrediction(nRec), afActualScore(nRec), afActualTarget(nRec), IsVotedRec(nRec, anVotedSig, anVotedRec, bLong))
+                Call LogScore(bLong, oDP, nRec, nScore, afPrediction(nRec), If(afActualScore Is Nothing, Single.NaN, afActualScore(nRec)), If(afActualTarget Is Nothing, Single.NaN, afActualTarget(nRec)), IsVotedRec(nRec, anVotedSig, anVotedRec, bLong))
             End If
         Next nRec
     End Sub
