@@ -40,6 +40,8 @@ Partial Public Class CBlockScoring
     ' <param name="oADOConn">ADO connection to this strategy</param>
     '
     Dim e As String = String.Empty
+    Dim oADOConn2 As CADOConnection = Nothing
+    Dim oIni As CIni = Nothing
     Try
 
 
@@ -57,7 +59,6 @@ Partial Public Class CBlockScoring
       mcolShortNNScoreValues = New Dictionary(Of String, Int16())
       mcolNNScoreLastDate = New Dictionary(Of String, DateTime)
 
-      Dim oADOConn2 As CADOConnection
       Dim sStrategyName As String = IO.Path.GetFileNameWithoutExtension(msStrategyPath)
       ' The script root joins the strategy file name and block ID. For example, "Trend.ots" with
       ' ID "B7" passes "Trend_B7_" to ScriptNameFix, and the input script name adds "Input".
@@ -66,7 +67,6 @@ Partial Public Class CBlockScoring
 
       goProcess.ProcessMajor = TL("Loading: %1: %2", IO.Path.GetFileNameWithoutExtension(msStrategyPath), msUniqueID)
 
-      Dim oIni As CIni
       oIni = New CIni(msStrategyPath, msUniqueID, sStrategyPassWord, oDB)
 
 
@@ -139,6 +139,12 @@ Partial Public Class CBlockScoring
       ' Errors are logged and not rethrown, so the caller sees a normal return. The filter
       ' collects native exception details into e for the log.
       LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & e, False)
+    Finally
+      If oADOConn2 IsNot Nothing Then
+        oADOConn2.Close()
+        oADOConn2.Dispose()
+      End If
+      If oIni IsNot Nothing Then oIni.Dispose()
     End Try
   End Sub
 
@@ -201,6 +207,7 @@ Partial Public Class CBlockScoring
         oADOConn.Update(oData, sSQL)
         oData.Dispose()
         oData = Nothing
+        oADOConn.Dispose()
 
         ' The network tables are read from the current strategy only when neither certainty table
         ' is in memory yet. This happens before the networks are pointed at sPath, because
@@ -450,13 +457,16 @@ Partial Public Class CBlockScoring
                                      "Data Source=" & sPath)
 
       oADOConn.Open()
-      ' Each drop is guarded, so a block whose tables were never fully created can still be
-      ' deleted.
-      If oADOConn.TableExists(msUniqueID & INPUTS_TABLE) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & INPUTS_TABLE & "]")
-      If oADOConn.TableExists(msUniqueID & SYSTEMPARAMS_TABLE) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & SYSTEMPARAMS_TABLE & "]")
-      If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-      oADOConn.Close()
-      oADOConn.Dispose()
+      Try
+        ' Each drop is guarded, so a block whose tables were never fully created can still be
+        ' deleted.
+        If oADOConn.TableExists(msUniqueID & INPUTS_TABLE) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & INPUTS_TABLE & "]")
+        If oADOConn.TableExists(msUniqueID & SYSTEMPARAMS_TABLE) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & SYSTEMPARAMS_TABLE & "]")
+        If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+      Finally
+        oADOConn.Close()
+        oADOConn.Dispose()
+      End Try
       oADOConn = Nothing
 
       CNeuralNetwork.DeleteResults(sPath, msUniqueID, False)
@@ -581,10 +591,11 @@ Partial Public Class CBlockScoring
     ' <param name="bSaveSettings">True when settings have been restored to the desired state for Saving to the Strategy</param>
     '
     Dim e As String = String.Empty
+    Dim sStrategyPathBak As String = msStrategyPath
+    Dim sUniqueIDBak As String = msUniqueID
     Try
       Dim sStrategy As String
       Dim sStrategyPath As String
-      Dim sStrategyPathBak As String
       Dim sUniqueID As String
 
       ' Without a second-strategy array, the base strategy is used together with its block ID at
@@ -602,7 +613,6 @@ Partial Public Class CBlockScoring
       sStrategyPath = AppPath() & "\Strategies\" & sStrategy & CStr(IIf(Right(LCase(sStrategy), 4) = ".ots", "", ".ots"))
 
       sStrategyPathBak = msStrategyPath
-      Dim sUniqueIDBak As String = msUniqueID
 
 
 
@@ -632,7 +642,7 @@ Partial Public Class CBlockScoring
       oADOConn.Close()
       oADOConn.Dispose()
 
-      CStrategyManager.DeleteScriptsOfThisBlock(sStrategy, msVBARootName)
+      CStrategyManager.DeleteScriptsOfThisBlock(sBaseStrategy, msVBARootName)
 
       Dim oIni As CIni = New CIni(sStrategyPath, msUniqueID, "", Nothing)
       InitNetworks(sStrategyPath, oIni)
@@ -697,6 +707,9 @@ Partial Public Class CBlockScoring
       End If
     Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf & e, False)
+    Finally
+      msUniqueID = sUniqueIDBak
+      msStrategyPath = sStrategyPathBak
     End Try
   End Sub
 
