@@ -289,6 +289,7 @@ Imports ZenveLor
             ' False before any dialog is shown.
             If Not goSecurity.AuthorizedStrategyWizard3 AndAlso delAddParam IsNot Nothing Then
                 MsgBox(TL("This block does not have any parameters which can be added to a Strategy Wizard experiment."), MsgBoxStyle.Information, TL("Strategy Wizard"))
+                dlg.Dispose()
                 Return False
             End If
             mdelAddParam = delAddParam
@@ -341,12 +342,15 @@ Imports ZenveLor
 
             oADOConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             oADOConn.Open()
-            ' Settings live in a table named after msUniqueID. Doubling any closing bracket keeps
-            ' the name inside the bracket-quoted identifier. A missing table is skipped rather
-            ' than dropped.
-            If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "]")
-            oADOConn.Close()
-            oADOConn.Dispose()
+            Try
+                ' Settings live in a table named after msUniqueID. Doubling any closing bracket keeps
+                ' the name inside the bracket-quoted identifier. A missing table is skipped rather
+                ' than dropped.
+                If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "]")
+            Finally
+                oADOConn.Close()
+                oADOConn.Dispose()
+            End Try
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
