@@ -40,7 +40,8 @@ Partial Public Class CBlockStops
                   'See if there are params
                   For Each oParamRow In mdtParameters.Rows
                      ' Parameter rows are matched to the stop by exact, case-sensitive name.
-                     If String.Compare(sStopName, oParamRow("Stop").ToString) = 0 Then
+                     If oParamRow.RowState <> DataRowState.Deleted AndAlso _
+                        String.Compare(sStopName, oParamRow("Stop").ToString) = 0 Then
                         If CBool(oParamRow("Optimize")) Then
                            NoOptimization = False
                            Exit Function
