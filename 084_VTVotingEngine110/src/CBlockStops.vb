@@ -349,32 +349,39 @@ Partial Public Class CBlockStops
             End If
             ' The tables must exist before CheckVersion, ValidateTables, UpdateStops and LoadStops
             ' run against this connection.
-            If oConn.State = ConnectionState.Closed Then oConn.Open()
-            ' This is True only when the Stops table itself was just created. Creating any of the
-            ' other three tables does not count.
-            bCreatedNewTable = CreateAllTables(oConn)
-            CheckVersion(oIni, oConn, sResultsPath)
-            ValidateTables(oConn)
-            ' SettingsDate is only stamped when UpdateStops reports that it changed something.
-            If UpdateStops(oConn, bCreatedNewTable) Then
-                oIni.SaveData("General", "SettingsDate", Now)
-            End If
-            LoadStops(oConn)
-            ' The connection is closed and disposed here whether it was built from the path or
-            ' wrapped around the caller's connection.
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-            ' ApplySettings reads SettingsDate back from the ini, so a date written by UpdateStops
-            ' above is the value it picks up.
-            ApplySettings(oIni)
-            ' LoadData returns #1/1/1970# when no SettingsDate is stored (see ApplySettings). On
-            ' the first load the current time is stamped in and saved.
-            If mdSettingsDate = #1/1/1970# Then
-                mdSettingsDate = Now
-                oIni.SaveData("General", "SettingsDate", mdSettingsDate)
-            End If
-            oIni.Dispose()
+            Try
+                If oConn.State = ConnectionState.Closed Then oConn.Open()
+                ' This is True only when the Stops table itself was just created. Creating any of the
+                ' other three tables does not count.
+                bCreatedNewTable = CreateAllTables(oConn)
+                CheckVersion(oIni, oConn, sResultsPath)
+                ValidateTables(oConn)
+                ' SettingsDate is only stamped when UpdateStops reports that it changed something.
+                If UpdateStops(oConn, bCreatedNewTable) Then
+                    oIni.SaveData("General", "SettingsDate", Now)
+                End If
+                LoadStops(oConn)
+                ' The connection is closed and disposed here whether it was built from the path or
+                ' wrapped around the caller's connection.
+                oConn.Close()
+                oConn.Dispose()
+                oConn = Nothing
+                ' ApplySettings reads SettingsDate back from the ini, so a date written by UpdateStops
+                ' above is the value it picks up.
+                ApplySettings(oIni)
+                ' LoadData returns #1/1/1970# when no SettingsDate is stored (see ApplySettings). On
+                ' the first load the current time is stamped in and saved.
+                If mdSettingsDate = #1/1/1970# Then
+                    mdSettingsDate = Now
+                    oIni.SaveData("General", "SettingsDate", mdSettingsDate)
+                End If
+            Finally
+                If Not oConn Is Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
+                End If
+                oIni.Dispose()
+            End Try
             ' State that has just been loaded counts as clean, even if SettingsDate or table
             ' updates were written to the file during the load.
             mbDirty = False
@@ -557,13 +564,16 @@ Partial Public Class CBlockStops
 
             Dim oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             oConn.Open()
-            If oConn.TableExists(msUniqueID & "_Stops") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Stops]")
-            If oConn.TableExists(msUniqueID & "_Parameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters]")
-            If oConn.TableExists(msUniqueID & "_EntryParameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_EntryParameters]")
-            If oConn.TableExists(msUniqueID & "_ReEntryParameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_ReEntryParameters]")
-            If oConn.TableExists(msUniqueID) Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-            oConn.Close()
-            oConn.Dispose()
+            Try
+                If oConn.TableExists(msUniqueID & "_Stops") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Stops]")
+                If oConn.TableExists(msUniqueID & "_Parameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters]")
+                If oConn.TableExists(msUniqueID & "_EntryParameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_EntryParameters]")
+                If oConn.TableExists(msUniqueID & "_ReEntryParameters") Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_ReEntryParameters]")
+                If oConn.TableExists(msUniqueID) Then oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sSource, False)
