@@ -361,13 +361,16 @@ Imports System.Security.Permissions
                             "Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;" & _
                             "Data Source=" & sPath)
             oConn.Open()
-            If oConn.TableExists(msUniqueID) Then
-                ' Closing brackets in the ID are doubled so it stays a single bracketed table
-                ' name. Nothing is dropped when the table is absent.
-                oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
-            End If
-            oConn.Close()
-            oConn.Dispose()
+            Try
+                If oConn.TableExists(msUniqueID) Then
+                    ' Closing brackets in the ID are doubled so it stays a single bracketed table
+                    ' name. Nothing is dropped when the table is absent.
+                    oConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
+                End If
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -511,7 +514,7 @@ Imports System.Security.Permissions
             ' Rebuilds the filter mask from the switches. Example: hit rate and signals on
             ' with APR off gives 1 Or 8 = 9.
             mnFilterBy = CType(CInt(IIf(bEnableMinHitRate = True, enuSystemFilter.enuHitRate, 0)) Or CInt(IIf(bEnableMinAPR = True, enuSystemFilter.enuAPR, 0)) Or _
-                    CInt(IIf(bEnableMinSignals = True, enuSystemFilter.enuNumSignals, 0)), enuSystemFilter)
+                    CInt(IIf(bEnableMinSignals = True, enuSystemFilter.enuNumSignals, 0)) Or CInt(mnFilterBy And enuSystemFilter.enuAvgPerTrade), enuSystemFilter)
             ' The new date marks the changed parameters; AnalyzePC hands mdSettingsDate to
             ' NeedToOptimize.
             mdSettingsDate = Now
@@ -647,7 +650,7 @@ Imports System.Security.Permissions
         ' Only ever sets bOptimized to True here; this method never clears it.
         If CStrategyBlockUtils.NeedToOptimize(tSettings, mdSettingsDate, tSettings.bForceFullOptimization) Then tSettings.bOptimized = True
 
-        Dim nIndex, nNumTracks, nTrack, nActive As Integer
+        Dim nIndex, nNumTracks, nTrack, nActive, nChild As Integer
         Dim tSignals As TypeSortSignals
         Dim oS As CVotingSignalsBase
         Dim oSorted As SortedList
@@ -749,10 +752,12 @@ Imports System.Security.Permissions
                 ' sorted list.
                 oSignals.UpdateTrackIndex(nPeriodicity, nCompression, tSignals.sName, nIndex, tSignals.bPassed Or tSignals.bForced, tSignals.bForced)
             Else
-                ' Systems are written back into ChildSignals at their rank, so after each pass
-                ' the child order itself follows the ranking.
-                oSignals.ChildSignals(nIndex) = tSignals.oSignals
-                oSignals.ChildSignals(nIndex).VotedPassed = tSignals.bPassed
+                ' Systems are written back into ChildSignals in rank order, skipping the slots
+                ' of track children, so after each pass the system order follows the ranking.
+                nChild = NextSystemSlot(oSignals, nChild)
+                oSignals.ChildSignals(nChild) = tSignals.oSignals
+                oSignals.ChildSignals(nChild).VotedPassed = tSignals.bPassed
+                nChild += 1
             End If
         Next nIndex
 
@@ -764,8 +769,10 @@ Imports System.Security.Permissions
             If tSignals.bSysTrack Then
                 oSignals.UpdateTrackIndex(nPeriodicity, nCompression, tSignals.sName, nIndex, tSignals.bForced, tSignals.bForced)
             Else
-                oSignals.ChildSignals(nIndex) = tSignals.oSignals
-                oSignals.ChildSignals(nIndex).VotedPassed = False
+                nChild = NextSystemSlot(oSignals, nChild)
+                oSignals.ChildSignals(nChild) = tSignals.oSignals
+                oSignals.ChildSignals(nChild).VotedPassed = False
+                nChild += 1
             End If
         Next nIndex
 
@@ -784,6 +791,12 @@ Imports System.Security.Permissions
         If ((mnFilterBy And enuSystemFilter.enuAvgPerTrade) <> 0) AndAlso tSignals.fAvgPerTrade < mfMinAvgPerTrade Then Return False
         If ((mnFilterBy And enuSystemFilter.enuNumSignals) <> 0) AndAlso tSignals.nNumSignals < mnMinSignals Then Return False
         Return True
+    End Function
+    Private Function NextSystemSlot(ByVal oSignals As CVotingSignalsBase, ByVal nChild As Integer) As Integer
+        Do While (Not oSignals.ChildSignals(nChild).HasVote) AndAlso oSignals.ChildSignals(nChild).HasTracks
+            nChild += 1
+        Loop
+        Return nChild
     End Function
 
 #Region " Private Structures "
@@ -826,7 +839,9 @@ Imports System.Security.Permissions
                     ' With no ranking, entries fall back to a case-insensitive name order.
                     ' System entries use their UniqueID as name; entries for children without
                     ' vote or tracks have no name.
-                    Return String.Compare(tSignals1.sName, tSignals2.sName, True)
+                    Dim nCmp As Integer = String.Compare(tSignals1.sName, tSignals2.sName, True)
+                    If nCmp <> 0 Then Return nCmp
+                    Return 1
                 Case enuSystemRate.enuAPR
                     If tSignals1.fAPR > tSignals2.fAPR Then Return -1
                     If tSignals1.fAPR < tSignals2.fAPR Then Return 1
@@ -932,6 +947,7 @@ Imports System.Security.Permissions
 
         oFrmProbe = New frmBlockSystemRankingProbe(oSignals, dBTEndDate, oDP, nRec, sMinHitRate, sMinAPR, sMinSignals, sMaxSystems)
         oFrmProbe.ShowDialog()
+        oFrmProbe.Dispose()
 
     End Sub
 
