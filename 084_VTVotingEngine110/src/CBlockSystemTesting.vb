@@ -211,7 +211,7 @@ Imports ZenveLor.modMain
                     sTimeframe = ", "
                 End If
 
-                sTimeframe = sTimeframe & TL("Current %1", CStr(IIf(mnTimeframe > 0, " +", " -")) & mnTimeframe.ToString)
+                sTimeframe = sTimeframe & TL("Current %1", CStr(IIf(mnTimeframe > 0, " +", " -")) & Abs(mnTimeframe).ToString)
             End If
 
             sTot2 = sTot2 & vbNewLine & msSymbol & sTimeframe
@@ -395,6 +395,7 @@ Imports ZenveLor.modMain
             End If
 
 
+            Try
             'open connection if closed
             If (oConn.State = ConnectionState.Closed) Then
                 oConn.Open()
@@ -428,8 +429,16 @@ Imports ZenveLor.modMain
             End If
 
             oIni.Dispose()
+            oIni = Nothing
             ' Freshly loaded settings match the file, so nothing is pending.
             mbDirty = False
+            Finally
+                If oConn IsNot Nothing Then
+                    oConn.Close()
+                    oConn.Dispose()
+                End If
+                If oIni IsNot Nothing Then oIni.Dispose()
+            End Try
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPrivateBag)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                                         "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPrivateBag, False)
@@ -584,19 +593,22 @@ Imports ZenveLor.modMain
                                            "Data Source=" & sPath)
 
             oConnection.Open()
-            If (oConnection.TableExists(msUniqueID & "_Systems")) Then
-                oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Systems]")
-            End If
-            If (oConnection.TableExists(msUniqueID & "_Parameters")) Then
-                oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters]")
-            End If
-            'Remove the table whose name matches the UniqueID because Magnify v1.out would check this table...not sure there was a time
-            'when the name matched the application version (i.e., branch), but just in case, drop this table too
-            If (oConnection.TableExists(msUniqueID)) Then
-                oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
-            End If
-            oConnection.Close()
-            oConnection.Dispose()
+            Try
+                If (oConnection.TableExists(msUniqueID & "_Systems")) Then
+                    oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Systems]")
+                End If
+                If (oConnection.TableExists(msUniqueID & "_Parameters")) Then
+                    oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "_Parameters]")
+                End If
+                'Remove the table whose name matches the UniqueID because Magnify v1.out would check this table...not sure there was a time
+                'when the name matched the application version (i.e., branch), but just in case, drop this table too
+                If (oConnection.TableExists(msUniqueID)) Then
+                    oConnection.ExecuteNonQuery("DROP TABLE [" & msUniqueID & "]")
+                End If
+            Finally
+                oConnection.Close()
+                oConnection.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPrivateBag)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
@@ -782,6 +794,7 @@ Imports ZenveLor.modMain
             ' msUniqueID selects the table names. It is switched to the source ID for loading and
             ' must be restored before DeleteSettings and SaveSettings below.
             msUniqueID = sUniqueID
+            Try
             'refresh the data variables
             LoadSystemsData(oConn)
 
@@ -792,8 +805,10 @@ Imports ZenveLor.modMain
             ApplySettings(oIni)
             oIni.Dispose()
 
+            Finally
             'Used below to save the settings to the profile
             msUniqueID = sSaveUniqueID
+            End Try
 
             If (bSaveSettings) Then
                 sProfile = AppPath() & "\Strategies\" & sBaseStrategy & ".ots"
@@ -1026,7 +1041,7 @@ Imports ZenveLor.modMain
                     oSystemClass = oSysInfo.oSystem.Class
 
                     For nPrint = 0 To oSignals.NumTracks(nPeriodicity, nCompression) - 1
-                        oSignals.TrackSignals(oDP.Periodicity, oDP.Compression, CShort(nPrint), sTrackName, Nothing, _
+                        oSignals.TrackSignals(nPeriodicity, nCompression, CShort(nPrint), sTrackName, Nothing, _
                                               Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                         If sName = sTrackName Then
                             oSignals.TrackStatistics(nPeriodicity, nCompression, CShort(nPrint), tSettings.dBTEndDate, oSysStats)
@@ -1077,6 +1092,7 @@ Imports ZenveLor.modMain
                                                 sPeriodDescription, sPrintDescription, sPrintParams, _
                                                 sPrintStats, True, oSystemClass)
             oAssistant.ShowDialog()
+            oAssistant.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPrivateBag)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
