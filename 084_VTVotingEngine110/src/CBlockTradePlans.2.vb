@@ -222,11 +222,14 @@ Partial Public Class CBlockTradePlans
 
             'Resave the xml file with new param settings.
             oADO.Open()
-            ' The template is saved under this block's msUniqueID in the strategy file at
-            ' msStrategyPath.
-            SaveTemplateData(oADO, moBaseTemplate, msUniqueID)
-            oADO.Close()
-            oADO.Dispose()
+            Try
+                ' The template is saved under this block's msUniqueID in the strategy file at
+                ' msStrategyPath.
+                SaveTemplateData(oADO, moBaseTemplate, msUniqueID)
+            Finally
+                oADO.Close()
+                oADO.Dispose()
+            End Try
             ' The working template is rebuilt from the edited base so that Analyze uses the new
             ' values.
             moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
@@ -269,24 +272,33 @@ Partial Public Class CBlockTradePlans
             oADO = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath, "")
             ' LoadTemplateData and CIni below read msUniqueID, so it temporarily holds the UID
             ' being loaded. It is put back at the restore below, before SaveSettings writes under
-            ' this block's own ID. An exception between the swap and the restore leaves sUID in
-            ' place.
+            ' this block's own ID. The restore also runs when an exception occurs between the
+            ' swap and the restore.
             sSavedUID = msUniqueID
             msUniqueID = sUID
-            oADO.Open()
-            moBaseTemplate = LoadTemplateData(moTradePlanMgr, sStrategy, msUniqueID, oADO)
-            moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
-            oADO.Close()
-            oADO.Dispose()
+            Try
+                oADO.Open()
+                Try
+                    moBaseTemplate = LoadTemplateData(moTradePlanMgr, sStrategy, msUniqueID, oADO)
+                    moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
+                Finally
+                    oADO.Close()
+                    oADO.Dispose()
+                End Try
 
-            'Validate that the template is correct for the strategy plot and raffs.
-            mbTemplateValid = If(moBaseTemplate IsNot Nothing AndAlso moBaseTemplate.ValidateForStrategies(nValidationError, sValidationMsg), True, False)
+                'Validate that the template is correct for the strategy plot and raffs.
+                mbTemplateValid = If(moBaseTemplate IsNot Nothing AndAlso moBaseTemplate.ValidateForStrategies(nValidationError, sValidationMsg), True, False)
 
-            'Copy the base (graphs and model settings) from the INI passed in to the INI of the main strategy file.
-            oINI = New CIni(sPath, msUniqueID, "", Nothing)
-            ApplySettings(oINI)
-            oINI.Dispose()
-            msUniqueID = sSavedUID
+                'Copy the base (graphs and model settings) from the INI passed in to the INI of the main strategy file.
+                oINI = New CIni(sPath, msUniqueID, "", Nothing)
+                Try
+                    ApplySettings(oINI)
+                Finally
+                    oINI.Dispose()
+                End Try
+            Finally
+                msUniqueID = sSavedUID
+            End Try
 
             'Copy the plotdefs, model input/rules/whatif from the current strategy to the original.
             'This is necessary because these blocks are used for stepping/optimization/inputs.
