@@ -36,7 +36,7 @@ Partial Public Class CBlockTradePlans
             Dim oOrder As COrderStrategy
             Dim oOTDP As COTDPBase
             Dim sStrategyName As String
-            Dim tCommissions As TypeTradeCommissions
+            Dim tCommissions As TypeTradeCommissions = tSettings.tCommissions
 
             ' Nothing is drawn until a template has been found for the block.
             If mbTemplateValid = False Then Exit Sub
@@ -106,7 +106,7 @@ Partial Public Class CBlockTradePlans
 
                     If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
                         moTradePlanMgr.CreateSpreadPlan(oPosition.oTradePlan, False)
-                        oPosition.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oPosition.nStartRec))
+                        oPosition.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oOrder.nSigEntryRec))
                     End If
                     ' Each drawn trade is sized at one unit, whatever quantity the template holds.
                     oPosition.oTradePlan.InitialQuantity = 1
@@ -304,6 +304,7 @@ Partial Public Class CBlockTradePlans
             frmSystem = New FrmSystemAssistant(sAssistantTitle, Nothing, msUniqueID, "", "", "", "", False, enuSystemClass.enuSystemClassOscillator)
 
             frmSystem.ShowDialog()
+            frmSystem.Dispose()
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sError) = True
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
