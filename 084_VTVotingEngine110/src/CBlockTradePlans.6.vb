@@ -223,7 +223,7 @@ Partial Public Class CBlockTradePlans
             If oReader.HasRows Then
 
                 oReader.Read()
-                sPriorTemplate = CStr(oReader("Template"))
+                sPriorTemplate = Convert.ToString(oReader("Template"))
 
             End If
             ' The reader is closed before further commands run on the same connection.
