@@ -358,8 +358,8 @@ Partial Public Class CBlockTradePlans
     Public Overrides Sub LoadSettings(ByVal sStrategyPath As String, ByVal sProfilePath As String, ByVal sResultsPath As String, ByVal sStrategyPassWord As String, ByVal oDB As DAO.Database, ByVal oADOConn As OleDb.OleDbConnection)
         Dim sProcName As String = "LoadSettings"
         Dim sTrace As String = String.Empty
-        Dim oIni As CIni
-        Dim oConn As CADOConnection
+        Dim oIni As CIni = Nothing
+        Dim oConn As CADOConnection = Nothing
         Dim nError As ITradePlan.enuValidationError
         Dim sError As String
 
@@ -412,6 +412,7 @@ Partial Public Class CBlockTradePlans
             moTradePlanMgr.UpdateSDKCollections()
 
             oIni.Dispose()
+            oIni = Nothing
             ' The connection is closed here even when it was built from the caller's oADOConn.
             oConn.Close()
             oConn.Dispose()
@@ -422,6 +423,12 @@ Partial Public Class CBlockTradePlans
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
+        Finally
+            If Not oIni Is Nothing Then oIni.Dispose()
+            If Not oConn Is Nothing Then
+                If oConn.State <> ConnectionState.Closed Then oConn.Close()
+                oConn.Dispose()
+            End If
         End Try
 
     End Sub
@@ -436,10 +443,12 @@ Partial Public Class CBlockTradePlans
     Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
         Dim sProcName As String = "SaveSettings"
         Dim sTrace As String = String.Empty
+        Dim oConn As CADOConnection = Nothing
+        Dim oIni As CIni = Nothing
 
         Try
-            Dim oConn As CADOConnection = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
-            Dim oIni As CIni = New CIni(sPath, Me.msUniqueID)
+            oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
+            oIni = New CIni(sPath, Me.msUniqueID)
 
             ZenveLor.modMain.goProcess.ProcessMajor = TL("Saving: %1: %2", Path.GetFileNameWithoutExtension(sPath), msUniqueID)
 
@@ -475,12 +484,20 @@ Partial Public Class CBlockTradePlans
             moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
 
             oIni.Dispose()
+            oIni = Nothing
             mbDirty = False
 
             oConn.Dispose()
+            oConn = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
+        Finally
+            If Not oIni Is Nothing Then oIni.Dispose()
+            If Not oConn Is Nothing Then
+                If oConn.State <> ConnectionState.Closed Then oConn.Close()
+                oConn.Dispose()
+            End If
         End Try
 
     End Sub
@@ -605,6 +622,7 @@ Partial Public Class CBlockTradePlans
                 ' the base plan, not the compiled copy.
                 Me.mbTemplateValid = Not Me.moBaseTemplate Is Nothing AndAlso moBaseTemplate.ValidateForStrategies(nError, sError)
             End If
+            Return bRetval
 
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
@@ -616,9 +634,10 @@ Partial Public Class CBlockTradePlans
     Public Overrides Sub DeleteSettings(ByVal sPath As String)
         Dim sProcName As String = "DeleteSettings"
         Dim sTrace As String = String.Empty
+        Dim oConn As CADOConnection = Nothing
 
         Try
-            Dim oConn As CADOConnection = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
+            oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
 
             oConn.Open()
 
@@ -639,9 +658,15 @@ Partial Public Class CBlockTradePlans
 
             oConn.Close()
             oConn.Dispose()
+            oConn = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
+        Finally
+            If Not oConn Is Nothing Then
+                If oConn.State <> ConnectionState.Closed Then oConn.Close()
+                oConn.Dispose()
+            End If
         End Try
 
     End Sub
