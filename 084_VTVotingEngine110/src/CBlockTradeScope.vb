@@ -572,24 +572,28 @@ Imports VTVBA110
             Dim sScriptName As String
 
             oDB.Open()
+            Try
+                sTableName = msUniqueID
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
 
-            sTableName = msUniqueID
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+                sTableName = msUniqueID & "_Data"
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
 
-            sTableName = msUniqueID & "_Data"
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+                sTableName = msUniqueID & "_Grid"
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
 
-            sTableName = msUniqueID & "_Grid"
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+                sTableName = msUniqueID & "_Lookup"
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
 
-            sTableName = msUniqueID & "_Lookup"
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+                sTableName = msUniqueID & "_Measurements"
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
 
-            sTableName = msUniqueID & "_Measurements"
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
-
-            sTableName = msUniqueID & "_SystemParams"
-            If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+                sTableName = msUniqueID & "_SystemParams"
+                If oDB.TableExists(sTableName) = True Then oDB.ExecuteNonQuery("DROP TABLE [" & sTableName & "]")
+            Finally
+                oDB.Close()
+                oDB.Dispose()
+            End Try
 
             sScriptName = IO.Path.GetFileNameWithoutExtension(sPath)
 
