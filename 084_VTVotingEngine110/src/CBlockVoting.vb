@@ -302,14 +302,17 @@ Public Class CBlockVoting
 
             oIni = New CIni(sStrategyPath, msUniqueID, sStrategyPassWord, oDB)
 
-            ApplySettings(oIni)
-            ' 1/1/1970 is the default ApplySettings returns when no date is stored. The first load
-            ' stamps the current date and writes it back.
-            If mdSettingsDate = #1/1/1970# Then
-                mdSettingsDate = Now
-                oIni.SaveData("General", "SettingsDate", mdSettingsDate)
-            End If
-            oIni.Dispose()
+            Try
+                ApplySettings(oIni)
+                ' 1/1/1970 is the default ApplySettings returns when no date is stored. The first load
+                ' stamps the current date and writes it back.
+                If mdSettingsDate = #1/1/1970# Then
+                    mdSettingsDate = Now
+                    oIni.SaveData("General", "SettingsDate", mdSettingsDate)
+                End If
+            Finally
+                oIni.Dispose()
+            End Try
 
             mbDirty = False
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sLastNativeException)
@@ -346,13 +349,16 @@ Public Class CBlockVoting
 
             oADODB = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             oADODB.Open()
-            If oADODB.TableExists(msUniqueID) Then
-                ' Settings live in a table named after the block ID. A "]" is doubled so it cannot
-                ' end the bracketed identifier early.
-                oADODB.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "]")
-            End If
-            oADODB.Close()
-            oADODB.Dispose()
+            Try
+                If oADODB.TableExists(msUniqueID) Then
+                    ' Settings live in a table named after the block ID. A "]" is doubled so it cannot
+                    ' end the bracketed identifier early.
+                    oADODB.ExecuteNonQuery("DROP TABLE [" & Replace(msUniqueID, "]", "]]") & "]")
+                End If
+            Finally
+                oADODB.Close()
+                oADODB.Dispose()
+            End Try
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sLastNativeException)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sLastNativeException, False)
         End Try
@@ -1026,7 +1032,7 @@ Public Class CBlockVoting
         For nIndex = 0 To nNumData - 1
             If atData(nIndex).anLongScore IsNot Nothing Then
                 ' BinarySearch requires anRec to be sorted ascending.
-                nRecIndex = Array.BinarySearch(atData(nIndex).anRec, nRec)
+                nRecIndex = Array.BinarySearch(atData(nIndex).anRec, 0, atData(nIndex).nNumSig, nRec)
                 If nRecIndex >= 0 Then
                     If (atData(nIndex).anSig(nRecIndex) And 7) <> 0 Then
                         ' The long score array is compared even for short signals. The comparison
