@@ -234,7 +234,7 @@ Partial Public Class CDP
                     While mlNumRec > lStartRec
                         ' Stops at the first bar that has a date. Each pass shifts every later
                         ' field down one slot and reduces the count by one.
-                        If madDate(0) <> CDate(Nothing) Then Exit While
+                        If madDate(lStartRec) <> CDate(Nothing) Then Exit While
                         For iIndex = lStartRec To mlNumRec - 2
                             madDate(iIndex) = madDate(iIndex + 1)
                             If Not moPeriod Is Nothing AndAlso _
