@@ -219,11 +219,11 @@ Partial Public Class CDP
                 colCalcSorted = New SortedList
                 For lCalc = 0 To mcolCalculations.Count - 1
                     oCalc = CType(mcolCalculations.GetByIndex(lCalc), CCalculationsBase)
-                    ' The key is a string, so it sorts character by character: an UpdateOrder
-                    ' of "10_..." comes before "2_...". The UniqueID suffix keeps calcs with
+                    ' The key is a string, so UpdateOrder is zero-padded to make it sort by
+                    ' number: "0000000002_..." comes before "0000000010_...". The UniqueID suffix keeps calcs with
                     ' the same UpdateOrder from colliding, because SortedList.Add throws on a
                     ' duplicate key.
-                    colCalcSorted.Add(oCalc.UpdateOrder & "_" & oCalc.UniqueID, oCalc)
+                    colCalcSorted.Add(CInt(oCalc.UpdateOrder).ToString("D10") & "_" & oCalc.UniqueID, oCalc)
                 Next
 
                 For Each oCalc In colCalcSorted.Values
@@ -407,9 +407,9 @@ Partial Public Class CDP
                     Return False
                 End If
                 lIndex = FindRecordByDate(dEndDate)
-                ' False is returned when the date is not found (< 0) or is the first record
-                ' (0). In both cases nothing is trimmed.
-                If lIndex <= 0 Then
+                ' False is returned when the date is not found (< 0). In that case nothing is
+                ' trimmed.
+                If lIndex < 0 Then
                     Return False
                 End If
 
