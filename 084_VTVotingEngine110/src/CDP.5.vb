@@ -294,15 +294,13 @@ Partial Public Class CDP
                 lVolume = lVolume + mafVolume(lCount)
             End If
 
-            ' The close is overwritten on every bar, so the last one wins. In the end test below,
-            ' AndAlso binds tighter than OrElse. A bar ends the child bar when its weekday matches
-            ' dAlignToDate's, or when a next bar exists and falls 7 or more days after the child
-            ' bar's first bar.
+            ' The close is overwritten on every bar, so the last one wins. A bar ends the child
+            ' bar when a next bar exists and falls in a different period of oTradePeriodPC.
             dClose = mafClose(lCount)
 
             '''' Determine if the current bar (lCount) is the last bar of the child period.
-            If madDate(lCount).DayOfWeek = dAlignToDate.DayOfWeek OrElse _
-                lCount < mlNumRec - 1 AndAlso madDate(lCount + 1) >= (madDate(lBar) + dSevenDays) Then
+            If lCount < mlNumRec - 1 AndAlso _
+                oTradePeriodPC.MakeTradeDate(madDate(lCount + 1)) <> oTradePeriodPC.MakeTradeDate(madDate(lCount)) Then
                 '''' Last bar of week
                 Call oChildDP.AddBar(madDate(lCount), malTBO(lCount), dOpen, dHigh, dLow, dClose, lVolume, 0, False)
                 dOpen = Single.NaN
@@ -789,6 +787,7 @@ Partial Public Class CDP
         Dim Fall As Single = 0
 
         For lRecNum = nStartRec To mlNumRec - 1
+            If lRecNum > mlNumRec - 1 Then Exit For
             originalOpen = mafOpen(lRecNum)
             originalHigh = mafHigh(lRecNum)
             originalLow = mafLow(lRecNum)
