@@ -145,6 +145,11 @@ Partial Public Class CDP
 						' Heikin-Ashi bars change only when a base bar completes or during
 						' historical loading. Plain live ticks leave them untouched.
 						If bNewBaseBar OrElse bHistorical Then
+							If Not bNewBaseBar Then
+								fOpen = fLast
+								fHigh = fLast
+								fLow = fLast
+							End If
 							ProcessTickHeikinAshi(dTradeDate, fOpen, fHigh, fLow, fLast, fVolume, bNewHABar, bProcessDP, nNumBarsAdded)
 						End If
 						Exit Sub
@@ -352,12 +357,14 @@ Partial Public Class CDP
 				CreateNewBar(mafClose(mlNumRec - 1) - 0.01F, fVolume, dTime, dTime, bProcessDP, nNumBarsAdded)
 				dTime = dTime.AddMilliseconds(1)
 			Loop
+			UpdateExistingBar(dTime.AddMilliseconds(-1), fLast, 0)
 		ElseIf fLast >= mafHigh(mlNumRec - 1) AndAlso fLast - mafLow(mlNumRec - 1) >= fRange Then
 			Do While fLast >= mafHigh(mlNumRec - 1) AndAlso fLast - mafLow(mlNumRec - 1) >= fRange
 				UpdateExistingBar(dTime, mafLow(mlNumRec - 1) + fRange, 0)
 				CreateNewBar(mafClose(mlNumRec - 1) + 0.01F, fVolume, dTime, dTime, bProcessDP, nNumBarsAdded)
 				dTime = dTime.AddMilliseconds(1)
 			Loop
+			UpdateExistingBar(dTime.AddMilliseconds(-1), fLast, 0)
 		Else
 			UpdateExistingBar(dTime, fLast, fVolume)
 		End If
