@@ -26,10 +26,10 @@ Partial Public Class CDP
 
         If mlNumRec = 0 Then
             If mnCalcParamUnit = enuPriceUnit.enuPriceUnitPoints Then
-                ' The first bar is floored to a multiple of mfUserParam1, but never below 0.01.
+                ' The first bar is floored to a multiple of the box size, but never below 0.01.
                 ' Example: price 103.7 with 5 gives 100.
-                Call CreateNewBar(CSng(Math.Max(Math.Floor(fPrice / mfUserParam1) * mfUserParam1, 0.01)), fVolume, dTime, dTime, bProcessDP, nNumBarsAdded)
-                mafOpenInt(0) = mfUserParam1
+                Call CreateNewBar(CSng(Math.Max(Math.Floor(fPrice / mfCalcParam) * mfCalcParam, 0.01)), fVolume, dTime, dTime, bProcessDP, nNumBarsAdded)
+                mafOpenInt(0) = mfCalcParam
             Else
                 Dim nOutNumBoxes As Integer = 0
                 Call GetNumPointAndFigureBoxes(dTime, fPrice, fPrice, True, fBoxSize, nOutNumBoxes)
@@ -452,6 +452,7 @@ NoNewBar:
                             mafLow(mlNumRec + nNumReplacements - 1) = afLow(k)
                             mafClose(mlNumRec + nNumReplacements - 1) = afClose(k)
                             mafVolume(mlNumRec + nNumReplacements - 1) = afVolume(k)
+                            If Me.moPeriod IsNot Nothing AndAlso Not Me.moPeriod.TimeBased Then madCloseDate(mlNumRec + nNumReplacements - 1) = adCloseDate(k)
                             mafOpenInt(mlNumRec + nNumReplacements - 1) = afOpenInt(k)
                             malTBO(mlNumRec + nNumReplacements - 1) = alTBO(k)
                         ElseIf adDate(k) > madDate(mlNumRec + nNumReplacements - 1) Then
@@ -654,7 +655,7 @@ NoNewBar:
 
             If nTicks <= 0 Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Or Me.moPeriod.Compression <= 0 Then
                 nLastBarNum = -1
-                Exit Function
+                Return nLastBarNum
             End If
 
             For i As Integer = 0 To nTicks - 1
