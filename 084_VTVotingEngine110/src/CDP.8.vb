@@ -242,7 +242,7 @@ Partial Public Class CDP
                     nDP2 += 1
                 End If
             Loop
-            If oDP1.Date(nDp1) = oDP2.Date(nDP2) Then
+            If nDp1 < oDP1.NumRec AndAlso nDP2 < oDP2.NumRec AndAlso oDP1.Date(nDp1) = oDP2.Date(nDP2) Then
                 nStart1 = nDp1
                 nStart2 = nDP2
             Else
@@ -283,8 +283,8 @@ Partial Public Class CDP
                 If oDP1.Date(nDp1) <> oDP2.Date(nDP2) Then
                     'Check to see if the dates are the same yet.
                     If oDP1.Date(nDp1) < oDP2.Date(nDP2) Then
-                        ' This catches up past dates that exist in one leg only. Both indices then
-                        ' land on the next shared date.
+                        ' This catches up past dates that exist in one leg only. The outer loop
+                        ' then rechecks until both indices land on the same date.
                         Do While oDP1.Date(nDp1) < oDP2.Date(nDP2) AndAlso nDp1 <= nDp1Last
                             nDp1 += 1
                         Loop
@@ -293,6 +293,7 @@ Partial Public Class CDP
                             nDP2 += 1
                         Loop
                     End If
+                    Continue Do
                 End If
 
                 ' An operator outside 1..6 matches no case. nOpen and nClose then stay at 0 for
@@ -334,22 +335,21 @@ Partial Public Class CDP
                     Case 5
                         If nRec < oDP.NumRec Then
                             oDP.SetDate(nRec, oDP1.ArrDate()(nDp1))
-                            ' Multiplication and division run left to right, so this is (p1 * w1 /
-                            ' p2) * w2 and fWeight2 scales the quotient rather than dividing it.
-                            ' With p1=100, w1=1, p2=50, w2=2 the result is 4, not 1. A zero price
+                            ' The weighted second leg is the divisor, so this is (p1 * w1) /
+                            ' (p2 * w2). With p1=100, w1=1, p2=50, w2=2 the result is 1. A zero price
                             ' in the divisor yields Infinity or NaN, not an exception.
-                            nOpen = oDP1.Open(nDp1) * fWeight1 / oDP2.Open(nDP2) * fWeight2
-                            nClose = oDP1.Close(nDp1) * fWeight1 / oDP2.Close(nDP2) * fWeight2
+                            nOpen = oDP1.Open(nDp1) * fWeight1 / (oDP2.Open(nDP2) * fWeight2)
+                            nClose = oDP1.Close(nDp1) * fWeight1 / (oDP2.Close(nDP2) * fWeight2)
 
                         End If
 
                     Case 6
                         If nRec < oDP.NumRec Then
                             oDP.SetDate(nRec, oDP2.ArrDate()(nDP2))
-                            ' Same left-to-right order as case 5: (p2 * w2 / p1) * w1, so fWeight1
-                            ' multiplies the quotient.
-                            nOpen = oDP2.Open(nDP2) * fWeight2 / oDP1.Open(nDp1) * fWeight1
-                            nClose = oDP2.Close(nDP2) * fWeight2 / oDP1.Close(nDp1) * fWeight1
+                            ' Same as case 5 with the legs swapped: (p2 * w2) / (p1 * w1), so
+                            ' fWeight1 scales the divisor.
+                            nOpen = oDP2.Open(nDP2) * fWeight2 / (oDP1.Open(nDp1) * fWeight1)
+                            nClose = oDP2.Close(nDP2) * fWeight2 / (oDP1.Close(nDp1) * fWeight1)
 
                         End If
                 End Select
@@ -370,6 +370,8 @@ Partial Public Class CDP
                 nDp1 += 1
                 nDP2 += 1
             Loop
+
+            oDP.SetNumRec(nRec)
 
             bPairTrader = True
 
@@ -465,7 +467,7 @@ Partial Public Class CDP
                             ' Only dates later than the last one stored are appended. A later
                             ' contract's bars that overlap dates already taken from an earlier one
                             ' are skipped, which keeps the series strictly ascending.
-                            If .dp.Date(lDP) > dDate Then
+                            If nRec = 0 OrElse .dp.Date(lDP) > dDate Then
                                 oDP.SetDate(nRec, .dp.Date(lDP))
                                 oDP.SetPrice(nRec, .dp.Open(lDP), .dp.High(lDP), .dp.Low(lDP), .dp.Close(lDP), .dp.Volume(lDP), .dp.OpenInt(lDP))
                                 dDate = .dp.Date(lDP)
