@@ -293,6 +293,8 @@ Partial Public Class CDP
                         oNewDP.ProcessTick(adDate(i).AddMilliseconds(j + 1), afHigh(i), afVolume(i), False, True, j)
                     End If
                     oNewDP.ProcessTick(adDate(i).AddMilliseconds(j + 1), afOpen(i), afVolume(i), False, True, j)
+                Else
+                    oNewDP.ProcessTick(adDate(i), afClose(i), afVolume(i), False, True, j)
                 End If
                 ' Stop once the scratch series holds more than 1.2 times nMaxNumBars, for example
                 ' 601 bars when nMaxNumBars is 500. The forward pass then starts at source index
