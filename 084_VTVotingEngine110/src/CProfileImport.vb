@@ -45,14 +45,16 @@ Public Class CProfileImport
             Dim oDBNewStrategy As DAO.Database = goDBEngine.OpenDatabase(sPath, False, False)
             Dim oDBOldProfile As DAO.Database = goDBEngine.OpenDatabase(sOldProfileLocation, False, False)
 
-            '--Copy SystemTesting Stuff
-            CopySystems(oDBNewStrategy, oDBOldProfile, oSystemTesting.UniqueID)
+            Try
+                '--Copy SystemTesting Stuff
+                CopySystems(oDBNewStrategy, oDBOldProfile, oSystemTesting.UniqueID)
 
-            '--Copy Orders Stuff
-            CopyStops(oDBNewStrategy, oDBOldProfile, oStops.UniqueID, sModelsPath)
-
-            oDBNewStrategy.Close()
-            oDBOldProfile.Close()
+                '--Copy Orders Stuff
+                CopyStops(oDBNewStrategy, oDBOldProfile, oStops.UniqueID, sModelsPath)
+            Finally
+                oDBNewStrategy.Close()
+                oDBOldProfile.Close()
+            End Try
             oDBNewStrategy = Nothing
             oDBOldProfile = Nothing
 
@@ -75,12 +77,11 @@ Public Class CProfileImport
             ' Checks for the suffix added on the previous pass. On the first pass the suffix is
             ' "_-1", so it is appended rather than replaced. For example, "Foo" becomes "Foo_0",
             ' then "Foo_1", and so on until no such .ots file exists.
-            If InStr(sStrategyName, "_" & CType(nIncrement - 1, String), CompareMethod.Text) = 0 Then
+            If Not sStrategyName.EndsWith("_" & CType(nIncrement - 1, String)) Then
                 sStrategyName = sStrategyName & "_" & CType(nIncrement, String)
             Else
-                ' Replaces every occurrence of the old suffix, ignoring case, and not only the
-                ' trailing one.
-                sStrategyName = Replace(sStrategyName, "_" & CType(nIncrement - 1, String), "_" & nIncrement.ToString, 1, -1, CompareMethod.Text)
+                ' Replaces only the trailing old suffix.
+                sStrategyName = sStrategyName.Substring(0, sStrategyName.Length - ("_" & CType(nIncrement - 1, String)).Length) & "_" & nIncrement.ToString
             End If
 
             GetUniqueStrategyName(sStrategyPath, sStrategyName, nIncrement + 1)
@@ -117,6 +118,7 @@ Public Class CProfileImport
         End While
 
         sSQL = "Select * From [" & sUniqueID & "_Parameters] Order By [Name] Asc"
+        rsSystems.Close()
         rsSystems = oDBStrategy.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
 
         While rsSystems.EOF = False
@@ -181,9 +183,11 @@ Public Class CProfileImport
             End While
 
             sSQL = "Select * From [INI] Order By [Section] Asc"
+            rsModel.Close()
             rsModel = oDBModel.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
 
             sSQL = "Select * From [" & sUniqueID & "_Parameters] Order By [Stop] Asc"
+            rsStrategy.Close()
             rsStrategy = oDBStrategy.OpenRecordset(sSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
 
             While rsStrategy.EOF = False
