@@ -955,7 +955,7 @@ Public Class CStrategyMain
                     ' Settings of removed blocks are deleted, and the settings date is bumped,
                     ' only when the tree itself changed, not when only the setup or chart
                     ' template changed.
-                    If Not bDoSave Then
+                    If oNewStartegyTree.CompareTo(oNewTree) <> 0 Then
                         CleanupSettings(oNewTree, oNewStartegyTree, sStrategyPath) ' Cleanup
                         oNewStartegyTree.mdSettingsDate = Now
                     End If
@@ -1057,13 +1057,16 @@ Public Class CStrategyMain
             oDB = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             oDB.Open()
 
-            ' Closing brackets in the ID are doubled so that the name stays inside the
-            ' bracketed identifier.
-            If oDB.TableExists(msUniqueID) Then oDB.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
-            If oDB.TableExists("_VotingTree") Then oDB.ExecuteNonQuery("DROP TABLE [_VotingTree]")
+            Try
+                ' Closing brackets in the ID are doubled so that the name stays inside the
+                ' bracketed identifier.
+                If oDB.TableExists(msUniqueID) Then oDB.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
+                If oDB.TableExists("_VotingTree") Then oDB.ExecuteNonQuery("DROP TABLE [_VotingTree]")
 
-            oDB.Close()
-            oDB.Dispose()
+            Finally
+                oDB.Close()
+                oDB.Dispose()
+            End Try
 
         Catch exc As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -2914,10 +2917,10 @@ Public Class CStrategyMain
                     sSymbol = sSymbol.Replace("||", "|")
                 Loop
 
-                ' Drops the first character, which is the leading separator when the root
-                ' block has no symbol of its own. Example: "|EURUSD|GBPUSD" gives {"EURUSD",
+                ' Drops the leading separator, present when the root block has no symbol
+                ' of its own. Example: "|EURUSD|GBPUSD" gives {"EURUSD",
                 ' "GBPUSD"}.
-                sSymbol = sSymbol.Substring(1)
+                sSymbol = sSymbol.TrimStart("|"c)
                 asSymbols = sSymbol.Split("|"c)
             End If
 
