@@ -283,6 +283,11 @@ Partial Public Class CStrategyManager
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, False)
+    Finally
+      If oADOConn Is Nothing AndAlso oConnection IsNot Nothing Then
+        If oConnection.State <> ConnectionState.Closed Then oConnection.Close()
+        oConnection.Dispose()
+      End If
     End Try
 
     Return bReturn
@@ -389,6 +394,7 @@ Partial Public Class CStrategyManager
 
       Return bValidStrategy
     Catch ex As Exception
+      If ors IsNot Nothing Then ors.Close()
       ' The failing block ID is logged before the exception is rethrown to the calling overload.
       Log("ValidateStrategy failure: sUniqueID = " & sUniqueID & _
           "  Message: " & ex.Message)
@@ -653,7 +659,9 @@ Partial Public Class CStrategyManager
       ' database and connection.
       Log("LoadVerifyCompileStrategy failure. Step=" & iStep & _
           vbNewLine & vbTab & "Strategy=" & sStrategy & ", BestStrategy Saved=" & sBestStrategy & ", BestStrategy Current=" & BestStrategy & _
-          vbNewLine & vbTab & "oDB-" & oDB.Name & vbTab & "ADO-" & oConnection.ConnectionString)
+          vbNewLine & vbTab & "oDB-" & If(oDB Is Nothing, "", oDB.Name) & vbTab & "ADO-" & If(oConnection Is Nothing, "", oConnection.ConnectionString))
+      If oConnection IsNot Nothing Then oConnection.Dispose()
+      If oDB IsNot Nothing Then oDB.Close()
       Throw ex
     End Try
   End Sub
