@@ -73,10 +73,10 @@ Partial Public Class CStrategyManager
 				nError = 4
 
 				'If a strategy no longer exists,then remove it from the list. Otherwise it'll loadnothing, which is undesired
-				For i = 0 To anStrategy.Count - 1
+				For i = anStrategy.Count - 1 To 0 Step -1
 					sStrategyFile = Dir(CStr(anStrategy(i)), FileAttribute.Normal) 'last param is necessary so it won't include hidden files!
 					If sStrategyFile.Length = 0 Then
-						anStrategy.Remove(sStrategyFile)
+						anStrategy.RemoveAt(i)
 					End If
 				Next i
 				nError = 5
@@ -175,6 +175,7 @@ Partial Public Class CStrategyManager
 				LoadStrategies = sMissingSymbols
 
 			Catch ex As Exception
+				mbLoadingStrategies = False
 				' nError holds the last step reached, which locates the failure inside this long
 				' sequence.
 				Log("LoadStrategies failure. Step=" & nError _
