@@ -68,11 +68,11 @@ Partial Public Class CStrategyManager
             Dim oDBLocal As DAO.Database
             Dim oIni As CIni
 
-            ' A local database is opened from msProfilePath unless both oDB and oADOConn are
+            ' A local database is opened from msProfilePath unless oDB is
             ' supplied.
-            If (oDB Is Nothing) Or (oADOConn Is Nothing) Then
+            If oDB Is Nothing Then
                 oDBLocal = goDBEngine.OpenDatabase(msProfilePath, False, False, Nothing)
-                oIni = New CIni(sProfilePath, msUniqueID, "", oDBLocal)
+                oIni = New CIni(msProfilePath, msUniqueID, "", oDBLocal)
             Else
                 oDBLocal = oDB
                 oIni = New CIni(msProfilePath, msUniqueID, "", oDBLocal)
@@ -155,7 +155,7 @@ Partial Public Class CStrategyManager
 
         Try
 
-            Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, Nothing)
+            Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, delAddBlock)
 
         Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
