@@ -173,6 +173,8 @@ Partial Public Class CStrategyManager
 
                     tSettings = tSettingsEntry
 
+                    oCurrentSignals = Nothing
+
                     ' In a floating dynamic backtest the strategy reuses its signals from the
                     ' previous combined result. Those were stored wrapped, with the strategy's
                     ' own signals as child 0 (see the wrapping after Analyze), so the wrapper
@@ -444,6 +446,9 @@ Partial Public Class CStrategyManager
 
         If nNumSignals = 0 Then Return False
 
+        ReDim anSignalList(anVoteStatus.Length - 1)
+        anVoteStatus.CopyTo(anSignalList, 0)
+
         ' Each source is "|"-delimited. Field 1 is the strategy UniqueID, and each field after
         ' it is counted as a reinforcing strategy. For example, "E|S1|S2|S3" gives the label
         ' "S1 (+2)".
@@ -544,7 +549,7 @@ Partial Public Class CStrategyManager
 
                     If Not bValid Then
 
-                        ' The snapshot is taken once, at the first rejection. Every later
+                        ' The snapshot is taken once, before any stops run. Every
                         ' rejection restores its record range from this copy, which undoes
                         ' what the stops wrote into anVoteStatus.
                         If anSignalList Is Nothing Then
