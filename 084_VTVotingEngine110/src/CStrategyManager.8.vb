@@ -204,7 +204,7 @@ Partial Public Class CStrategyManager
                         nRec2 = nRec1
                     End If
 
-                    anDstSig(nNumDstRec - 1) = anSrcSig(nRec1) And &H600
+                    anDstSig(nNumDstRec - 1) = anDstSig(nNumDstRec - 1) Or (anSrcSig(nRec1) And &H600)
                     anLongDstScore(nRec1) = anLongSrcScore(nRec1)
                     anShortDstScore(nRec1) = anShortSrcScore(nRec1)
                     anDstRec(nNumDstRec - 1) = nRec1
