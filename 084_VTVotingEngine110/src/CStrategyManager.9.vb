@@ -126,7 +126,7 @@ Partial Public Class CStrategyManager
                                         lVoteStopFlags = CLng(alVoteExitRecs.GetValue(k))
                                     End If
                                     k = k - 1
-                                Loop While k > 0 And lVoteStopFlags = 0
+                                Loop While k >= 0 And lVoteStopFlags = 0
                                 Exit For
                             End If
                         Next
@@ -489,7 +489,7 @@ Partial Public Class CStrategyManager
             If Not oStrategy Is Nothing Then
                 oStrategy.Plot(sUniqueID, sName, oDP, nPeriodicity, nCompression, _
                                     aoEnableStrategies(i).nSigEntryRec, _
-                                    aoEnableStrategies(i).nExitRec - aoEnableStrategies(i).nSigEntryRec + 1, _
+                                    IIf(aoEnableStrategies(i).nExitRec = 0, oDP.NumRec - 1, aoEnableStrategies(i).nExitRec) - aoEnableStrategies(i).nSigEntryRec + 1, _
                                     oSymbol, oResult, oSignals, oPlot, oDisplaySettings, _
                                     tSettings)
             End If
