@@ -162,11 +162,16 @@ Partial Public Class CStrategyManager
             If mcolStrategies.Contains(sPath) Then
                 Throw New Exception("AddStrategy: duplicate strategy - " & sPath)
             Else
-                ' The entry is stored before InitStrategy runs, so if InitStrategy throws, the
-                ' object stays in the list and StrategyAdded is not raised.
+                ' The entry is stored before InitStrategy runs. If InitStrategy throws, the
+                ' entry is taken out of the list again and StrategyAdded is not raised.
                 mcolStrategies.Add(sPath, oStrategy)
 
-                InitStrategy(oStrategy, sPath, oDB, oADOConn)
+                Try
+                    InitStrategy(oStrategy, sPath, oDB, oADOConn)
+                Catch
+                    mcolStrategies.Remove(sPath)
+                    Throw
+                End Try
                 RaiseEvent StrategyAdded(oStrategy.UniqueID)
             End If
 
