@@ -298,6 +298,9 @@ Partial Public Class CTradeScope
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oConnFrom IsNot Nothing Then oConnFrom.Dispose()
+            If oConnTo IsNot Nothing Then oConnTo.Dispose()
         End Try
 
     End Sub
@@ -316,17 +319,17 @@ Partial Public Class CTradeScope
 
         nNumSymbols = goWorld.GetAllSymbols(colSymbols)
 
+        If Not IO.File.Exists(msPath) Then
+            goMouse.Done()
+            Return False
+        End If
+
         ' The old tables must be gone before CreateDataTable, because CREATE TABLE on an
         ' existing table fails.
         DeleteData()
 
         CreateDataTable()
         GetTimeframes()
-
-        If Not IO.File.Exists(msPath) Then
-            goMouse.Done()
-            Return False
-        End If
         oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
         oConn.Open()
 
@@ -592,9 +595,9 @@ Partial Public Class CTradeScope
             ' Entries stay Nothing for bars where CalculateScope finds no samples.
             ReDim aoResult(oDP.NumRec - 1)
 
-            ' Record 0 passes nHistRec = 0, which CalculateScope handles on the same path as a
-            ' current-bar request.
-            For nRec = 0 To oDP.NumRec - 1
+            ' Record 0 is skipped and left Nothing, because CalculateScope handles nHistRec = 0
+            ' on the same path as a current-bar request.
+            For nRec = 1 To oDP.NumRec - 1
                 CalculateScope(oDP, oDailyDP, bSymbol, afData, nRec, False, aoResult(nRec))
             Next
 
@@ -817,7 +820,7 @@ Partial Public Class CTradeScope
 
         nSample = manBins(mnNumVariables)
 
-        sCriteria = "SELECT High, Low FROM [" & CTradeScope.DATA_TABLE & "] WHERE "
+        sCriteria = "SELECT High, Low FROM [" & IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE & "] WHERE "
 
         If bUseLookup Then
             sCriteria &= " Symbol = '" & VelnoMex.modDBUtils.SQLFixup(sSymbol) & "' AND "
@@ -876,8 +879,8 @@ Partial Public Class CTradeScope
             oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
             oConn.Open()
 
-            If oConn.TableExists(CTradeScope.DATA_TABLE) Then
-                oData = oConn.GetDataTable(sCriteria, CTradeScope.DATA_TABLE)
+            If oConn.TableExists(IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE) Then
+                oData = oConn.GetDataTable(sCriteria, IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE)
 
                 If Not oData Is Nothing Then
 
@@ -1333,9 +1336,9 @@ Partial Public Class CTradeScope
             nNumSamples = anDDSamples(lRec)
 
             If nNumSamples > 0 Then
-                ' Rescaling applies only when bUseSymbolLookup is set. Global lookup entries
-                ' are used as stored.
-                If bUseSymbolLookup Then
+                ' Rescaling applies only to raw counts from the data table. Lookup entries
+                ' are already percentages and are used as stored.
+                If bEmpiricalAnalysis = False Then
 
                     For nBin = 0 To nTotalBins - 1
                         amGridPts(lRec, nBin) = amGridPts(lRec, nBin) / nNumSamples * 100
@@ -2479,7 +2482,7 @@ ByVal oConn As VelnoMex.CADOConnection) As Boolean
                                     ' and the boundaries are Low(20), Low(40), High(59),
                                     ' High(79).
                                     nDataInc = CInt(System.Math.Floor(nTotalRecs / manBins(i)))
-                                    For j = 0 To System.Convert.ToInt32(System.Math.Floor(CDec(manBins(i) - 1)) / 2) - 1
+                                    For j = 0 To System.Convert.ToInt32(System.Math.Floor(CDec(manBins(i) - 1) / 2)) - 1
                                         afGrid(i, j) = anDataL(nDataInc * (j + 1))
                                         afGrid(i, manBins(i) - j - 2) = anDataH(nTotalRecs - nDataInc * (j + 1) - 1)
                                     Next
