@@ -252,7 +252,7 @@ Public Class CTradeScopeManager
                     oSourceDP = oDP.GetDP(ZenveLor.enuDPConfirmation.enuDPConfirmationTimeFrame, ZenveLor.enuPeriodicity.enuPeriodDaily, 1)
                 End If
 
-                If nRec > 0 Then
+                If nRec >= 0 Then
                     If oDP.Periodicity = ZenveLor.enuPeriodicity.enuPeriodDaily And oDP.Compression = 1 Then
                         nLocalRecNum = nRec
                     Else
@@ -345,6 +345,9 @@ Public Class CTradeScopeManager
                 InitializeAnalysis()
             End If
 
+            If Not moFrmTradeScopeMgr Is Nothing Then
+                moFrmTradeScopeMgr.Dispose()
+            End If
             moFrmTradeScopeMgr = New frmTradeScopeManager
             moFrmTradeScopeMgr.Initialize()
 
