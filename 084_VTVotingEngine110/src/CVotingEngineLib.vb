@@ -350,10 +350,7 @@ Public Class CVotingEngineLib
     Public Function WaitInitVotingEngine() As String
         Dim sHandledException As String = String.Empty
         Try
-            Dim dtStart As Date
-
-            dtStart = Now
-            While mbInitialized = False AndAlso dtStart.AddSeconds(60) > Now
+            While mbInitialized = False
                 Application.DoEvents()
                 Thread.Sleep(10)
             End While
