@@ -444,6 +444,7 @@ Partial Public Class CVotingSignals : Inherits CVotingSignalsBase : Implements I
                 End If
 
                 oOrders = New COrders(oDBResults)
+                Try
 
                 With oOrders
                     ' tmpAnalysisSettings is never assigned, so Initialize gets default settings,
@@ -458,11 +459,13 @@ Partial Public Class CVotingSignals : Inherits CVotingSignalsBase : Implements I
                         .SaveOrders(oDP, aoOrders, tStats, tAnalyzeSettings)
                     End If
 
-                    ' If SaveOrders throws, Dispose and the reset of ProcessMajor are skipped, and
+                    ' If SaveOrders throws, Dispose and the reset of ProcessMajor still run, and
                     ' the exception reaches the handler in SaveOrders.
-                    .Dispose()
                 End With
-                goProcess.ProcessMajor = String.Empty
+                Finally
+                    oOrders.Dispose()
+                    goProcess.ProcessMajor = String.Empty
+                End Try
             End If
 
         End If
