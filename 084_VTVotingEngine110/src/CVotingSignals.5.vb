@@ -106,11 +106,11 @@ Partial Public Class CVotingSignals
             End If
 
             If Not Me.anLongScore Is Nothing Then
-                ReDim anLongScore(Me.anLongScore.Length)
+                ReDim anLongScore(Me.anLongScore.Length - 1)
                 Me.anLongScore.CopyTo(anLongScore, 0)
             End If
             If Not Me.anShortScore Is Nothing Then
-                ReDim anShortScore(Me.anShortScore.Length)
+                ReDim anShortScore(Me.anShortScore.Length - 1)
                 Me.anShortScore.CopyTo(anShortScore, 0)
             End If
             ' Returns the record just after the range.
@@ -265,7 +265,7 @@ Partial Public Class CVotingSignals
                         Else
                             bFullScore = (aoOrders(nOrderIndex + 1).nSigEntryRec >= nRec)
                         End If
-                        If bFullScore Then
+                        If bFullScore AndAlso Not oDP Is Nothing Then
                             Dim nSigExitRec As Integer
                             nSigExitRec = oDP.GetPivotPointForDate(oDP.Date(nRec), IIf(aoOrders(nOrderIndex).bLong, enuPivotPointType.enuPeak, enuPivotPointType.enuValley))
                             If nSigExitRec >= aoOrders(nOrderIndex).nSigExitRec Then
@@ -297,7 +297,7 @@ Partial Public Class CVotingSignals
             Else
                 tVoteLine.CalcSignalStats(nRec, nVote, bAllStrategies, bFullScore, New COrderStrategy, tStats)
             End If
-            tStats.dSignalDate = oDP.Date(nRec)
+            If Not oDP Is Nothing Then tStats.dSignalDate = oDP.Date(nRec)
 
             ' The ADV cutoff is kept only when an order matches. Otherwise both it and adv are
             ' zero.
@@ -503,8 +503,9 @@ Partial Public Class CVotingSignals
                 Next
 
             ElseIf Not (anLongScore Is Nothing And anShortScore Is Nothing And oSignals.anLongScore Is Nothing And oSignals.anShortScore Is Nothing) Then
-                ' Unless all four arrays are Nothing, this side sorts after the other when the
-                ' other lacks a score array, and before it otherwise.
+                ' When both sides lack a score array they compare equal. Otherwise this side sorts
+                ' after the other when the other lacks a score array, and before it otherwise.
+                If (oSignals.anLongScore Is Nothing Or oSignals.anShortScore Is Nothing) And (anLongScore Is Nothing Or anShortScore Is Nothing) Then Return 0
                 If oSignals.anLongScore Is Nothing Or oSignals.anShortScore Is Nothing Then Return 1
                 Return -1
             End If
@@ -703,9 +704,9 @@ Partial Public Class CVotingSignals
             Me.anRec = anRec
             ' The Short scores are widened into the caller's Integer arrays. VotedSignals must
             ' return both score arrays.
-            ReDim anLongScore(anScoreLong.GetLength(0))
+            ReDim anLongScore(anScoreLong.GetLength(0) - 1)
             anScoreLong.CopyTo(anLongScore, 0)
-            ReDim anShortScore(anScoreShort.GetLength(0))
+            ReDim anShortScore(anScoreShort.GetLength(0) - 1)
             anScoreShort.CopyTo(anShortScore, 0)
             nColor = 0
         End Sub
