@@ -87,7 +87,7 @@ Partial Public Class CVotingSignals
 								dFrom = oDPFrom.TradePeriodPC.PrevTradeDate(dTo)
 								If VelnoMex.modUtility.CompareDates(dFrom, oDPFrom.Date(nRec)) <> 0 Then Continue For
 							End If
-							For nIdx = nLast + 1 To nDst
+							For nIdx = nLast + 1 To Math.Min(nDst, oDPTo.NumRec - 1)
 								abLongDst(nIdx) = abLongs(nRec)
 								abShortDst(nIdx) = abShorts(nRec)
 							Next
@@ -249,6 +249,7 @@ Partial Public Class CVotingTree
 		Try
 			Dim sSection As String
 			Dim oFile As New VelnoMex.CIni(sPath, sIniTable, sPassWord, oDB)
+			Try
 
 			' Runs before the General keys are read, so a Setup cleared by the upgrade is what
 			' gets loaded.
@@ -262,7 +263,9 @@ Partial Public Class CVotingTree
 			msSetup = oFile.LoadData("General", "Setup", "")
 			msTemplate = oFile.LoadData("General", "Template", "")
 
-			oFile.Dispose()
+			Finally
+				oFile.Dispose()
+			End Try
 		Catch ex As Exception When VT_Base2000.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
 			VT_Base2000.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
 		End Try
@@ -272,6 +275,7 @@ Partial Public Class CVotingTree
 		Dim sStack As String = String.Empty
 		Try
 			Dim oFile As New VelnoMex.CIni(sPath, sIniTable)
+			Try
 
 			If moBlock Is Nothing Then
 				oFile.SaveData("Start", "Section", "")
@@ -284,7 +288,9 @@ Partial Public Class CVotingTree
 			oFile.SaveData("General", "SettingsDate", Now)
 			oFile.SaveData("General", "Setup", msSetup)
 			oFile.SaveData("General", "Template", msTemplate)
-			oFile.Dispose()
+			Finally
+				oFile.Dispose()
+			End Try
 		Catch ex As Exception When VT_Base2000.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
 			VT_Base2000.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
 		End Try
