@@ -513,7 +513,7 @@ Public Class ctlAIEditor
         Try
             Dim nRow As Integer
             Dim nType As Integer
-            Dim frmFormula As New VTVBA110.frmFormulaBuilder
+            Dim frmFormula As VTVBA110.frmFormulaBuilder
             Dim aoSystems() As CSystemBase
             Dim frmSystem As frmAISystemSelection
             Dim sSymbol As String
@@ -724,10 +724,10 @@ Public Class ctlAIEditor
                             matInputs(nInput).sSymbol = oRowView.Item("Symbol")
                         End If
                         sTemp = oRowView.Item("Timeframe").ToString
-                        ' The text comes from TimeframeToString, and only its last two characters
-                        ' are parsed: "Current +3" gives 3 and "Current -2" gives -2.
+                        ' The text comes from TimeframeToString, and the part after "Current" is
+                        ' parsed: "Current +3" gives 3 and "Current -12" gives -12.
                         If sTemp <> "Current" Then
-                            matInputs(nInput).nTimeframe = CInt(sTemp.Substring(sTemp.Length - 2, 2))
+                            matInputs(nInput).nTimeframe = CInt(sTemp.Replace("Current", "").Trim)
                         Else
                             matInputs(nInput).nTimeframe = 0
                         End If
