@@ -100,7 +100,7 @@ Friend Class ctlAITarget
         txtParameter.Text = CStr(fParameter)
         ' This runs after SelectedIndex is assigned, so it overrides whatever the
         ' SelectedIndexChanged handler just set for this field.
-        txtParameter.Visible = mbExtraTargets And (nTargetType = 6 Or nTargetType = 7 Or nTargetType = 10)
+        txtParameter.Visible = mbExtraTargets And (nTargetType = 7 Or nTargetType = 8 Or nTargetType = 11)
 
         txtVBATargetLong.Text = sVBATargetLong
         txtVBATargetShort.Text = sVBATargetShort
@@ -262,7 +262,7 @@ Friend Class ctlAITarget
         Dim oErrors() As CIDE.VBAErrorMsg
         Dim sWhat As String = IIf(bLong, "Long", "Short")
 
-        fdlg.Initialize(TL("Add " & sWhat & "Target Measurement"), Editor.Enums.UserType.eVBATarget)
+        fdlg.Initialize(TL("Add " & sWhat & " Target Measurement"), Editor.Enums.UserType.eVBATarget)
 
         fdlg.ShowSaveToLibraryButton = False
         fdlg.ShowSymbolButton = False
