@@ -166,8 +166,8 @@ Friend Class ctlAdvisorFiltering
             Exit Function
         End If
         ' CInt rounds half to even, so "100.5" becomes 100 and passes the check. A numeric value
-        ' beyond Integer range makes CInt throw instead of showing the message.
-        nValue = CInt(txtMinAdvisor.Text)
+        ' beyond Integer range is clamped first, so it shows the range message.
+        nValue = CInt(Math.Max(-1.0, Math.Min(101.0, CDbl(txtMinAdvisor.Text))))
         If nValue < 0 Or nValue > 100 Then MsgBox(TL("The advisor cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation) : Exit Function
         Return ctlOptimization.ValidateInput
     End Function
