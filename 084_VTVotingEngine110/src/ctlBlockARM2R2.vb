@@ -214,12 +214,25 @@ Friend Class ctlBlockARM2R2
             sCommodity = cmbCommodity.Text
             nIndex = GetCommodityIndex(cmbCommodity.Text)
 
-            ' Each option set to True raises FuturesCheckedChanged. That handler looks up the
+            ' An option that changes to True raises FuturesCheckedChanged. That handler looks up the
             ' commodity now shown in the dropdown, so it loads that commodity's stored values.
+            ' An option that was already checked raises nothing, so the boxes are refilled below.
             optFuturesCustom.Checked = (matFutures(nIndex).nIndex = 0)
             optFutures55.Checked = (matFutures(nIndex).nIndex = 3)
             optFutures60.Checked = (matFutures(nIndex).nIndex = 2)
             optFutures65.Checked = (matFutures(nIndex).nIndex = 1)
+
+            If Not mbSemaphore Then
+                Try
+                    mbSemaphore = True
+                    SetKBValue(txtFuturesMinAdv, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinAdvisor)
+                    SetKBValue(txtFuturesMinHits, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinHits)
+                    SetKBValue(txtFuturesMinDev, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinDeviation)
+                    SetKBValue(txtFuturesMinRewRisk, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinRewardRisk)
+                Finally
+                    mbSemaphore = False
+                End Try
+            End If
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
