@@ -7,6 +7,8 @@ Imports ZenveLor
 Friend Class ctlBlockARM2R2Probe
     Inherits ctlBase
 
+    Private m_oIconStream As System.IO.Stream
+
     'Public sections for sending input / receiving output from ARM2 Knowledgebase, by setting local variables
 
     Friend Sub SetupVoteProbe(ByVal oDP As CNSDPBase, _
@@ -37,11 +39,11 @@ Friend Class ctlBlockARM2R2Probe
             'Display Information about the signals
             If (Not tARM2Output Is Nothing) Then
                 ' Knowledge-base text comes first. If a sign was found but no output came back,
-                ' neither fallback applies and the label keeps its text.
+                ' the no-match text is shown.
                 lblArm2R2.Text = tARM2Output.skbInfo
             ElseIf ((nVotedSignal = 0) And (nSigNeededMotive = 0)) Then
                 lblArm2R2.Text = "No signal."
-            ElseIf ((nVotedSignal <> 0) And (nSigNeededMotive = 0)) Then
+            Else
                 lblArm2R2.Text = "Unable to find a knowledgebase match."
             End If
             ' Sign 1 shows Long and -1 shows Short; with no sign and no vote the picture keeps its
@@ -52,11 +54,15 @@ Friend Class ctlBlockARM2R2Probe
                 ' and FromStream fails.
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
                 ' Image.FromStream needs the stream to stay open while the image is in use.
+                ReleaseIcon()
                 picArm2R2.Image = Image.FromStream(istream)
+                m_oIconStream = istream
             ElseIf nSigNeededMotive = -1 Then
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
+                ReleaseIcon()
                 picArm2R2.Image = Image.FromStream(istream)
+                m_oIconStream = istream
             ElseIf nVotedSignal <> 0 Then
                 'Two Cases, Now, if it voted for a signal and there just wasn' a K-B Entry, Use and X (Note, this shouldn't happen as
                 'ListboxItemsToTag should now be throwing out too low of probabilities)
@@ -64,9 +70,19 @@ Friend Class ctlBlockARM2R2Probe
 
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
+                ReleaseIcon()
                 picArm2R2.Image = Image.FromStream(istream)
+                m_oIconStream = istream
             End If
         End With
+    End Sub
+
+    Private Sub ReleaseIcon()
+        Dim oOld As Image = picArm2R2.Image
+        picArm2R2.Image = Nothing
+        If oOld IsNot Nothing Then oOld.Dispose()
+        If m_oIconStream IsNot Nothing Then m_oIconStream.Dispose()
+        m_oIconStream = Nothing
     End Sub
 
     ''' <summary>
