@@ -132,7 +132,7 @@ Friend Class ctlBlockConfirmation
       
     End Sub
 
-    Private Sub txtToleranceAfter_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtToleranceAfter.KeyDown
+    Private Sub txtToleranceAfter_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtToleranceAfter.KeyDown, txtToleranceBefore.KeyDown
         Dim sSTACK As String = ""
 
         Try
@@ -140,7 +140,7 @@ Friend Class ctlBlockConfirmation
             'mdelAddParam is only set in the form context (-> strategy properties dlg)
             If Not mdelAddParam Is Nothing Then
 
-                ' Only in parameter mode. Outside it, this box is filtered by
+                ' Only in parameter mode. Outside it, these boxes are filtered by
                 ' txtTolerance_KeyPress.
                 e.Handled = True
 
