@@ -373,11 +373,12 @@ Public Class ctlBlockStopsExits
                                 ' The value is written into the stop object and read back. If the
                                 ' stop stores something other than what was typed, the cell
                                 ' reverts to its old value and the user is warned.
-                                oStop.ParameterValue(tdbParameters.Bookmark) = fValue
+                                Dim nParam As Integer = CInt(mdvParameters(tdbParameters.Bookmark).Item("Parameter"))
+                                oStop.ParameterValue(nParam) = fValue
 
-                                If fValue <> oStop.ParameterValue(tdbParameters.Bookmark) Then
+                                If fValue <> oStop.ParameterValue(nParam) Then
                                     tdbParameters.Columns.Item(e.ColIndex).Text = e.OldValue
-                                    MsgBox(TL("The parameter value you entered for '%1' is invalid.  Please re-enter.", oStop.ParameterName(tdbParameters.Bookmark)), MsgBoxStyle.Exclamation, TL("Invalid Parameter Value"))
+                                    MsgBox(TL("The parameter value you entered for '%1' is invalid.  Please re-enter.", oStop.ParameterName(nParam)), MsgBoxStyle.Exclamation, TL("Invalid Parameter Value"))
                                 End If
                             End If
                         End If
