@@ -679,7 +679,7 @@ Friend Class ctlBlockSystemTesting
             nRow = tdbSystems.SelectedRows.Item(0)
 
             Dim sName As String
-            sName = "Name='" & SQLFixup(tdbSystems.Columns("System").CellText(nRow)) & "'"
+            sName = "Name='" & SQLFixup(tdbSystems.Columns("Name").CellText(nRow)) & "'"
 
             mdvParameters.RowFilter = sName
             GetFlags()
