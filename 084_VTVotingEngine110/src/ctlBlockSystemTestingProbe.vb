@@ -57,6 +57,8 @@ Friend Class ctlBlockSystemTestingProbe
         Dim oRes As New VTVotingEngineResource110.VotingEngineResource
         ' The Signal column's text is never shown. The handler paints an icon in its place.
         tdbSystems.Splits(0).DisplayColumns(1).OwnerDraw = True
+        If moLongImage IsNot Nothing Then moLongImage.Dispose()
+        If moShortImage IsNot Nothing Then moShortImage.Dispose()
         moLongImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico"))
         moShortImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico"))
 
