@@ -515,7 +515,7 @@ Partial Friend Class ctlGAAccuracy
                 MsgBox(modLocalize.TL("The desired signals needs to be a numeric value!"), MsgBoxStyle.Exclamation, "GA Signals")
                 Exit Function
             Else
-                nDesiredSignals = CType(Trim(txtDesiredSignals.Text), Int32)
+                nDesiredSignals = CType(Trim(txtDesiredSignals.Text), Single)
                 If nDesiredSignals <= 0 Then
                     MsgBox(modLocalize.TL("The minimum uniqueness needs to be a positive number!"), MsgBoxStyle.Exclamation, "GA Signals")
                     Exit Function
@@ -581,8 +581,8 @@ Partial Friend Class ctlGAAccuracy
             If bShortKeyMergeable Then
                 sInfo &= modLocalize.TL("Short Signals\nNumber of rules: %1", nShortSignals)
 
-                If nLongSignalTriggers > 0 Then
-                    sInfo &= vbCrLf & modLocalize.TL("Number of signals: %1", CInt(nShortRuleCount / nLongSignalTriggers * 1000))
+                If nShortSignalTriggers > 0 Then
+                    sInfo &= vbCrLf & modLocalize.TL("Number of signals: %1", CInt(nShortRuleCount / nShortSignalTriggers * 1000))
                 End If
             Else
                 sInfo &= modLocalize.TL("No rules for Short Signals.")
