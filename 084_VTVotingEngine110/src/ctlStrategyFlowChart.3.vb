@@ -159,7 +159,7 @@ Partial Public Class ctlStrategyFlowChart
 
             Dim oTree As CVotingTree
             oTree = GetTopParent(moTree.GetTreeCollection, msBlockID)
-            If Not oTree Is Nothing Then
+            If Not oTree Is Nothing AndAlso oTree.maoTree.Length > 0 Then
                 If oTree.maoTree(0).moBlock.UniqueID = oTree.moBlock.UniqueID Then
                     'If the first child is the same block, use this as the block to attach to.
                     sLastParentID = oTree.moBlock.UniqueID
