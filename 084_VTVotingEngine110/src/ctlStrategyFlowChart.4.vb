@@ -145,6 +145,7 @@ Partial Public Class ctlStrategyFlowChart
          TypeOf oTree.moBlock Is CBlockNSP35 OrElse
          TypeOf oTree.moBlock Is CBlockNSP41 Then
         myBlock.chkType.Enabled = False
+        myBlock.Checked = False
         oTree.moBlock.BlockChecked = False
       End If
 
@@ -225,14 +226,14 @@ Partial Public Class ctlStrategyFlowChart
 
   ''' <summary>
   ''' Adds to nSize instead of setting it, so the caller must pass 0. Every input after the first,
-  ''' at every depth, adds one block height plus mnSpacingX; first inputs add nothing because they
+  ''' at every depth, adds one block height plus mnSpacingY; first inputs add nothing because they
   ''' share their parent's row. Example: three leaf inputs, height 40, spacing 25 give 2 * 65 =
   ''' 130.
   ''' </summary>
   Private Sub GetVerticalSize(ByVal oTree As CVotingTree, ByRef nSize As Integer)
       'determine vertical size given height of blocks....
       Dim nBlockHeight As Integer = mnCurrentBlockHeight
-      Dim nBuffer As Integer = mnSpacingX
+      Dim nBuffer As Integer = mnSpacingY
       For i As Integer = 0 To oTree.maoTree.Length - 1
           GetVerticalSize(oTree.maoTree(i), nSize)
           If i > 0 Then
@@ -1112,6 +1113,7 @@ Partial Public Class ctlStrategyFlowChart
                           ' Example: Left 400 and spacing 25 give nLeftPos 388, since 25 \ 2 =
                           ' 12.
                           sVertParentLeft = oControl.Name
+                          nDistanceLeft = mnX - mnOffsetX + nStartX - oControl.Left
 
                           'includes backwards arrow for 5px depended on spacingx/2
                           nLeftPos = oControl.Left - mnSpacingX \ 2
