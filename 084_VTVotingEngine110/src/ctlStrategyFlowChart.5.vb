@@ -272,8 +272,12 @@ Partial Public Class ctlStrategyFlowChart
 			End If
 
 		ElseIf (oOldParent Is Nothing = False) And (bHorizontal = True) Then
-			' Clears every branch of the old parent, not just the moved block.
-			oOldParent.maoTree = New CVotingTree() {}
+			' Removes only the moved block from the old parent.
+			If oOldParent.maoTree.Length > 1 Then
+				CleanUpTopParent(oTreeToMove, oOldParent)
+			Else
+				oOldParent.maoTree = New CVotingTree() {}
+			End If
 			bHorizontalRearrange = True
 
 		ElseIf (bHorizontal = False) Then
@@ -283,6 +287,8 @@ Partial Public Class ctlStrategyFlowChart
             Else
                 If oOldChild Is Nothing = False Then
                     oOldParent.maoTree(0) = oOldChild
+                Else
+                    oOldParent.maoTree = New CVotingTree() {}
                 End If
             End If
 			bHorizontalRearrange = True
