@@ -227,7 +227,7 @@ Partial Public Class ctlStrategyFlowChart
 
             'Set the location of the top of the timeframes frame
             fraTimeFrames.Top = fraChartTemplate.Bottom + 8
-            fraTimeFrames.Height = Me.Bottom - 8 - fraTimeFrames.Top
+            fraTimeFrames.Height = Me.Height - 8 - fraTimeFrames.Top
 
             Dim nOffset As Integer = pnlFlowChart.Top - (lblAdvisorVoting.Top + lblAdvisorVoting.Height)
 
@@ -587,6 +587,9 @@ Partial Public Class ctlStrategyFlowChart
         End If
 
         'Set up a drag event
+        RemoveHandler oBlockLabel.MouseDown, AddressOf LabelMouseDown
+        RemoveHandler oBlockLabel.MouseMove, AddressOf LabelMouseMove
+        RemoveHandler oBlockLabel.MouseUp, AddressOf LabelMouseUp
         AddHandler oBlockLabel.MouseDown, AddressOf LabelMouseDown
         AddHandler oBlockLabel.MouseMove, AddressOf LabelMouseMove
         AddHandler oBlockLabel.MouseUp, AddressOf LabelMouseUp
