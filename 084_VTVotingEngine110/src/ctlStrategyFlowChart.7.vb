@@ -347,13 +347,13 @@ Partial Public Class ctlStrategyFlowChart
             Next
 
             ' A classic OT voting block may end the strategy only when it has more than one branch
-            ' and every branch feeds it directly from a Stops block.
+            ' and every branch feeds it directly from a Stops or Trade Plans block.
             If moTree.moBlock.AllowedAsLastBlock = False Then
                 If TypeOf moTree.moBlock Is CBlockClassicOTVoting Then
                     If moTree.maoTree.GetLength(0) > 1 Then
                         For nBranch = 0 To moTree.maoTree.GetLength(0) - 1
                             If TypeOf moTree.maoTree(nBranch).moBlock Is CBlockStops = False And _
-                                TypeOf moTree.moBlock Is CBlockTradePlans = False Then
+                                TypeOf moTree.maoTree(nBranch).moBlock Is CBlockTradePlans = False Then
                                 ValidateStrategy = TL("The last block needs to be an Orders block or Trade Plans block. Without an Orders or Trade Plans block, no exits are generated. As an alternative a voting block immediately preceded by orders blocks in all branches would work as well.")
                                 Exit Function
                             End If
