@@ -457,10 +457,10 @@ ProceedFromHere:
         Dim sNativeInfo As String = String.Empty
 
         Try
-            Dim poPen As Pen = New Pen(Color.Black)
-
             ' Painting can be switched off through mbPaintFlowChart.
             If Not mbPaintFlowChart Then Exit Sub
+
+            Dim poPen As Pen = New Pen(Color.Black)
 
             Dim poBlock As ctlBlock
 
@@ -489,6 +489,7 @@ ProceedFromHere:
                             DrawParentBlockConnection(poBlock, poGraphics, poPen)
                         End If
 
+                        poPen.Dispose()
                         poPen = New Pen(Color.Black)
 
                         ' SetOffsets fills nX, nY and nId by reference. DrawConnectingLine and
