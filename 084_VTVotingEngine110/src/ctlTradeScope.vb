@@ -49,10 +49,13 @@ Friend Class ctlTradeScope
         'Set the combo from teh assigned template
         'Collect the list of tempaltes from the appPath
         Dim sPath As String = VelnoMex.modAppUtils.AppPath & "\TradeScope\"
-        ' When the TradeScope folder is missing, nothing below runs: variables, outlook, anchor,
-        ' unit, periods and the dirty flag keep their previous values.
+        ' When the TradeScope folder is missing, only "None" is offered and the remaining
+        ' values are still loaded.
         If System.IO.Directory.Exists(sPath) = False Then
-            Exit Sub
+            cmbTemplates.Items.Clear()
+            cmbTemplates.Items.Add("None")
+            cmbTemplates.SelectedItem = "None"
+            msTemplate = "None"
         Else
             Dim asFiles() As String = System.IO.Directory.GetFiles(sPath, "*.otd")
             Dim asTemplates() As String 'Collection of template names
@@ -69,6 +72,7 @@ Friend Class ctlTradeScope
                     ' The template name is matched without regard to case.
                     If String.Compare(sTemplate, asTemplates(i), True) = 0 Then
                         bInTemplates = True
+                        sTemplate = asTemplates(i)
                     End If
                 Next
             End If
@@ -312,9 +316,9 @@ Friend Class ctlTradeScope
     ''' </summary>
     Private Overloads Function DirtyControls() As Boolean
         Dim bDirty As Boolean
-        ' Compared numerically, so "5.0" still equals 5 and is not dirty. CSng throws on
-        ' non-numeric text.
-        If mbDirty = False AndAlso CSng(txtOutlook.Text) = mnOutlook Then
+        ' Compared numerically, so "5.0" still equals 5 and is not dirty. Non-numeric text
+        ' counts as a change.
+        If mbDirty = False AndAlso IsNumeric(txtOutlook.Text) AndAlso CSng(txtOutlook.Text) = mnOutlook Then
             bDirty = False
         Else
             bDirty = True
@@ -348,7 +352,7 @@ Friend Class ctlTradeScope
         Else
             bDirty = True
         End If
-        If bDirty = False AndAlso CSng(txtPeriods.Text) = mnATRPeriods Then
+        If bDirty = False AndAlso IsNumeric(txtPeriods.Text) AndAlso CSng(txtPeriods.Text) = mnATRPeriods Then
             bDirty = False
         Else
             bDirty = True
