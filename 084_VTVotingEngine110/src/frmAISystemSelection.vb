@@ -81,8 +81,8 @@ Friend Class frmAISystemSelection
             Dim sNewValue As String = tdbParameters.Columns(e.ColIndex).Text
 
             If mbAllowRange Then
-                ' In range mode, only values with a colon after the first character are checked;
-                ' other text is accepted as typed.
+                ' In range mode, values with a colon after the first character are checked as
+                ' ranges; other text must be a plain number.
                 If sNewValue.IndexOf(":"c) > 0 Then
                     sSplit = sNewValue.Split(":"c)
                     If sSplit.Length <> 3 Then
@@ -96,10 +96,16 @@ Friend Class frmAISystemSelection
                             End If
                         Next i
                     End If
+                ElseIf Not IsNumeric(sNewValue.Trim) Then
+                    bError = True
                 End If
             Else
-                ' The Value column is String-typed, so this check is against String.
+                ' The Value column is String-typed, so this check is against String; the value
+                ' must also be numeric.
                 bError = Not VelnoMex.CGrid.ValidateGridData(e, mdtParameters.Columns(sColumn).DataType, sNewValue)
+                If Not bError AndAlso Not IsNumeric(sNewValue.Trim) Then
+                    bError = True
+                End If
             End If
             If bError Then
                 ' A rejected edit is undone by restoring the old text rather than cancelling the
@@ -233,6 +239,7 @@ Friend Class frmAISystemSelection
         Dim nParam As Integer
         Dim nInner As Integer
         Dim dVal As Single
+        Dim decVal As Decimal
         Dim sVal As String
         Dim bOuterLoop As Boolean
         Dim asSplit() As String
@@ -290,7 +297,7 @@ Friend Class frmAISystemSelection
                 ReDim aoSystems(0)
                 aoSystems(0) = osBase
                 Do
-                    For i = 0 To aoSystems(nWorkingSystem).NumParameters - 1
+                    For i = 0 To aoSystems(0).NumParameters - 1
                         nInner = 0
                         If abIncludesRange(i) Then
                             'Add all inner values
@@ -299,6 +306,7 @@ Friend Class frmAISystemSelection
                                 ' adVals(i) holds the lower bound, so each working system gets the
                                 ' full lower-to-upper sweep.
                                 dVal = adVals(i) 'Use the current value this inner loop looks at; as a starting point for each working system.
+                                decVal = CDec(adVals(i))
                                 'Insert the current value into all working systems.
                                 Do
                                     osWorkingSystem = CVotingEngineLib.CreateSystemObject(GetProgID(sSystem))
@@ -325,8 +333,9 @@ Friend Class frmAISystemSelection
                                     ' upper bound still gives one system at the lower bound. A
                                     ' step of zero or less never passes the upper bound, so only
                                     ' the cap ends the loop.
-                                    dVal += adValsStep(i)
-                                Loop While dVal <= adValsUpper(i)
+                                    decVal += CDec(adValsStep(i))
+                                    dVal = CSng(decVal)
+                                Loop While decVal <= CDec(adValsUpper(i))
 
                             Next nWorkingSystem
 
@@ -359,12 +368,15 @@ Friend Class frmAISystemSelection
     Private Function ValidateInput() As Boolean
 
         If Len(Trim(txtTolerance.Text)) > 0 Then
-            ' CInt rounds, so "-0.4" passes as 0 and "2.5" becomes 2. An empty box skips the
-            ' check.
+            ' CInt rounds, so "-0.4" passes as 0 and "2.5" becomes 2. An empty box is
+            ' rejected.
             If (Not IsNumeric(Trim(txtTolerance.Text))) OrElse CInt(txtTolerance.Text) < 0 Then
                 MsgBox(ZenveLor.modLocalize.TL("The tolerance value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation)
                 Exit Function
             End If
+        Else
+            MsgBox(ZenveLor.modLocalize.TL("The tolerance value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation)
+            Exit Function
         End If
 
         ValidateInput = True
