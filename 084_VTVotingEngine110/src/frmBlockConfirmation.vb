@@ -96,7 +96,7 @@ Friend Class frmBlockConfirmation
         Try
             ' On a modal form, any DialogResult other than None closes the dialog once this
             ' handler returns.
-            If mbBlockReadOnly Then Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
+            If mbBlockReadOnly Then Me.DialogResult = System.Windows.Forms.DialogResult.Cancel : Exit Sub
 
             ' cmdOK has no DialogResult of its own, so failed validation leaves the dialog open
             ' for correction.
