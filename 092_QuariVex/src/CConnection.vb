@@ -196,7 +196,7 @@ Public Class CConnection
 
       moSockLock.AcquireReaderLock()
       Try
-        If mnInBufLen < 2 Then Return False
+        If mnInBufLen < 4 Then Return False
         ' Same framing rule as GetInput: the Int32 at mnInBufStart is the full message length, and
         ' the message is ready only when that many bytes are buffered.
         nMsgLen = BitConverter.ToInt32(mabyInBuf, mnInBufStart)
@@ -386,9 +386,9 @@ Public Class CConnection
       CreateSocket()
 
       ' The start time is kept across repeated attempts, so the connect timeout is measured from
-      ' the first attempt. CheckConnectStatus resets it on timeout so the next attempt starts a
-      ' new clock.
-      If mdBeginConnectTime = Date.MinValue Then mdBeginConnectTime = Now
+      ' the first attempt. CheckConnectStatus resets it on timeout, and a completed connect ends
+      ' the series, so the next attempt starts a new clock.
+      If mdBeginConnectTime = Date.MinValue OrElse mdEndConnectTime >= mdBeginConnectTime Then mdBeginConnectTime = Now
       ' Begin an ASYNCRONOUS connect.  This connect cannot block, event if
       ' the Socket is blocking.  It will return immediately.
       moSocket.BeginConnect(moEndPoint, AddressOf ConnectCallback, Me)
@@ -562,7 +562,7 @@ Public Class CConnection
 
       bLockedForRead = True
       '  Make sure there is still binary data available.
-      If mnInBufLen < 2 Then Return False
+      If mnInBufLen < 4 Then Return False
       '  Make sure there is an entire CommData available.
       nMsgLen = BitConverter.ToInt32(mabyInBuf, mnInBufStart)
       If nMsgLen <= 0 Or mnInBufLen < nMsgLen Then Return False
@@ -576,7 +576,7 @@ Public Class CConnection
     Catch oEx As Threading.ThreadAbortException
       Throw oEx
     Catch oEx As Exception
-      moSockLock.ReleaseWriterLock() : bLockedForRead = False
+      If bLockedForRead Then moSockLock.ReleaseReaderLock() : bLockedForRead = False
       LogException(oEx) : Disconnect() : Throw GetException(oEx)
     Finally
       If bLockedForRead Then moSockLock.ReleaseReaderLock()
@@ -606,7 +606,7 @@ Public Class CConnection
       Disconnect() : Throw GetException(oEx)
     End Try
     '  Consume all of the data, if necessary.
-    If bConsume Then Consume(mnInBufLen)
+    If bConsume Then Consume(nNumBytes)
   End Sub
 
   ' Return the entire input stream as a String, and consume it.
@@ -616,11 +616,12 @@ Public Class CConnection
     moSockLock.AcquireReaderLock()
     Try
       If mnInBufLen > 0 Then
-        sData = System.Text.Encoding.UTF8.GetString(mabyInBuf, mnInBufStart, mnInBufLen)
+        Dim nLen As Integer = mnInBufLen
+        sData = System.Text.Encoding.UTF8.GetString(mabyInBuf, mnInBufStart, nLen)
         ' Release the lock so that the data can be consumed.
         moSockLock.ReleaseReaderLock()
         If bConsume Then
-          Consume(mnInBufLen)
+          Consume(nLen)
         End If
       Else
         ' Release the lock.
@@ -646,7 +647,7 @@ Public Class CConnection
         ' Release the lock so that the data can be consumed.
         moSockLock.ReleaseReaderLock()
         If bConsume Then
-          Consume(mnInBufLen)
+          Consume(nNumBytes)
         End If
       Else
         moSockLock.ReleaseReaderLock()
@@ -966,7 +967,7 @@ Public Class CConnection
       Throw GetException(oEx)
     Finally
       ' Set the blocking to it's original state.
-      If bBlock Then moSocket.Blocking = bBlocking
+      If bBlock AndAlso Not fs Is Nothing Then moSocket.Blocking = bBlocking
       ' close the file.
       If Not fs Is Nothing Then fs.Close()
     End Try
@@ -1229,6 +1230,7 @@ Public Class CConnection
 
   Private Sub CreateSocket()
     '   Create the Socket
+    If Not moSocket Is Nothing Then moSocket.Close()
     moSocket = New Socket(moEndPoint.Address.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
     SetRemoteHost()
     SetSocketOptions()
