@@ -437,6 +437,9 @@ Public Class CStopsNSP_NNTrailingProfit : Inherits CStopBase
             ReDim afLongArray(oDP.NumRec - 1)
             ReDim afLongLoss(oDP.NumRec - 1)
             Dim bActive As Boolean = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lFlatRec, lStop, fTargetFlat, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bActive And lEntryRec = 0 Then bActive = oSignals.GetNextTrade(lFlatRec, lEntryRec, lExitRec, lFlatRec, lStop, fTargetFlat, bLong)
             While bActive = True And lEntryRec > 0
                 lBarCount = 0
 

@@ -136,6 +136,9 @@ ExitProc:
 
             If oDP.NumRec <= CInt(ParameterValue(0)) Then GoTo ExitProc
             bTrade = oSignals.GetNextTrade(0, lEntryBar, lExitBar, nSignal, lEntryRec, fLevel, bLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the plot, as CalculateExit gives it no stop.
+            If bTrade And lEntryBar = 0 Then bTrade = oSignals.GetNextTrade(lExitBar, lEntryBar, lExitBar, nSignal, lEntryRec, fLevel, bLong)
             If lEntryBar <= 0 Then GoTo ExitProc
 
             If Not oIndicators.indHighestHigh(0, oDP.NumRec, oDP.ArrHigh, CInt(ParameterValue(0)), fHigh) Then GoTo ExitProc

@@ -362,9 +362,9 @@ Public Class CStopIchiCloud
             'Create array for storing stop values so they can be graphed
             ReDim fStops(oDP.NumRec - 1)
 
-            ' The loop ends at the first trade starting on bar 0, because entry lookups read the
-            ' prior bar. Later trades are then not drawn either.
+            ' A first trade starting on bar 0 is skipped, because entry lookups read the prior bar.
             bHasValue = oSignals.GetNextTrade(0, nStartTrade, lEndTrade, nExit, nDir, fEntryPrice, bLongTrade)
+            If bHasValue And nStartTrade = 0 Then bHasValue = oSignals.GetNextTrade(nExit, nStartTrade, lEndTrade, nExit, nDir, fEntryPrice, bLongTrade)
             If bAlwaysAbove Then bLongTrade = False
             If bAlwaysBelow Then bLongTrade = True
 

@@ -251,8 +251,9 @@ Public Class CVWAPFixedLossStop
 
             ' Loop through the trades
             bMore = oSignals.GetNextTrade(0, nEntryRec, nExitRec, nTrade, nExitFill, fEntryValue, bLong)
-            ' The loop stops at the first trade whose entry is bar 0 or earlier, because CalcStop
-            ' needs the bar before entry. Trades after it are not drawn.
+            ' A first trade whose entry is bar 0 is skipped, because CalcStop needs the bar before
+            ' entry.
+            If bMore And nEntryRec = 0 Then bMore = oSignals.GetNextTrade(nTrade, nEntryRec, nExitRec, nTrade, nExitFill, fEntryValue, bLong)
             While bMore And nEntryRec > 0
                 If Not GetVWAPBands(bLong, _
                                      nEntryRec, _

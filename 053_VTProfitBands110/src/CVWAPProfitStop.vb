@@ -103,8 +103,8 @@ Public Class CVWAPProfitStop
         End Try
     End Sub
     ''' <summary>
-    ''' Draws the target line for each trade, starting from record 0. An entry record of 0 ends the
-    ''' loop, which keeps ATR lookups at bar 0 or later.
+    ''' Draws the target line for each trade, starting from record 0. A trade entered on record 0
+    ''' is skipped, which keeps ATR lookups at bar 0 or later.
     ''' </summary>
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short)
         Dim sNativeInfo As String = String.Empty
@@ -162,6 +162,7 @@ Public Class CVWAPProfitStop
             ReDim afValsForPlot(oDP.NumRec - 1)
             ReDim anRecsForPlot(oDP.NumRec - 1)
             bStarted = oSignals.GetNextTrade(0, nEntryRecord, nExitRecord, nNextRecord, nX, fEntryValue, bLong)
+            If bStarted And nEntryRecord = 0 Then bStarted = oSignals.GetNextTrade(nNextRecord, nEntryRecord, nExitRecord, nNextRecord, nX, fEntryValue, bLong)
             Do While bStarted = True And nEntryRecord > 0
                 ' Passing False means the drawn line always tests highs and lows, not closes.
                 Call Me.CalcExitInternal(bLong, oDP, oIndicators, oPlot, nEntryRecord, nExitRecord, fEntryValue, False, anLongAdvisor, anShortAdvisor, afVWAPBand, anRecsForPlot, afValsForPlot, tExitInfo)

@@ -152,8 +152,8 @@ Public Class CMZFixedLossStop
         Dim lLastNewRec As Integer
         Dim nTotalVectors As Integer
 
-        ' GetNextTrade resumes from lLastNewRec on each pass. The loop stops at the first trade
-        ' whose entry bar is 0 or less, matching the entry guard in CalculateExit.
+        ' GetNextTrade resumes from lLastNewRec on each pass. A first trade whose entry bar is 0 is
+        ' skipped, matching the entry guard in CalculateExit.
         Try
 
             ' Exit if there is no PriceData.
@@ -167,6 +167,7 @@ Public Class CMZFixedLossStop
 
             ' Get first valid trade.
             bDataFound = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lLastNewRec, nTradeVectors, fEntryLevel, bLong)
+            If bDataFound And lEntryRec = 0 Then bDataFound = oSignals.GetNextTrade(lLastNewRec, lEntryRec, lExitRec, lLastNewRec, nTradeVectors, fEntryLevel, bLong)
 
             ' While we have trades to plot..
             While bDataFound And lEntryRec > 0

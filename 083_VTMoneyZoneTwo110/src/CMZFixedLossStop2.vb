@@ -151,8 +151,8 @@ Public Class CMZFixedLossStop2
         Dim lLastNewRec As Integer
         Dim nTotalVectors As Integer
 
-        ' GetNextTrade resumes from lLastNewRec on each pass. The loop ends at the first trade
-        ' with an entry bar of 0 or less.
+        ' GetNextTrade resumes from lLastNewRec on each pass. A first trade with an entry bar of 0
+        ' is skipped.
         Try
 
             ' Exit if there is no PriceData.
@@ -166,6 +166,7 @@ Public Class CMZFixedLossStop2
 
             ' Get first valid trade.
             bDataFound = oSignals.GetNextTrade(0, lEntryRec, lExitRec, lLastNewRec, nTradeVectors, fEntryLevel, bLong)
+            If bDataFound And lEntryRec = 0 Then bDataFound = oSignals.GetNextTrade(lLastNewRec, lEntryRec, lExitRec, lLastNewRec, nTradeVectors, fEntryLevel, bLong)
 
             ' While we have trades to plot..
             While bDataFound And lEntryRec > 0

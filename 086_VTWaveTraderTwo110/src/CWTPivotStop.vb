@@ -156,8 +156,8 @@ Public Class CWTPivotStop
             If oDP.NumRec <= 0 Then Exit Sub
 
             bFound = oSignals.GetNextTrade(0, lEntryRec, lEndRec, tICBase.lExitRec, tICBase.nSignal, fEntryPrice, bLong)
-            ' If the first entry is on bar 0 or earlier, nothing is drawn, because the margin
-            ' reads the bar before entry.
+            ' A first entry on bar 0 is skipped, because the margin reads the bar before entry.
+            If bFound And lEntryRec = 0 Then bFound = oSignals.GetNextTrade(lEndRec, lEntryRec, lEndRec, tICBase.lExitRec, tICBase.nSignal, fEntryPrice, bLong)
             If lEntryRec <= 0 Then Exit Sub
             While bFound
                 If bLong Then

@@ -143,6 +143,10 @@ Public Class CStopsNSP_BreakEven
             Dim bNextTrade As Boolean
             bNextTrade = oSignals.GetNextTrade(0, lEnterCandleRange, lExitIndex, lExitTradeNum, lEntryTradeNum, _
                                                fEntryPrice, bTradeLong)
+            ' Only the first trade can enter at record 0 (entries only move forward). It is skipped
+            ' rather than ending the walk, since the stop reads the bar before entry.
+            If bNextTrade And lEnterCandleRange = 0 Then bNextTrade = oSignals.GetNextTrade(lExitTradeNum, lEnterCandleRange, lExitIndex, lExitTradeNum, lEntryTradeNum, _
+                                               fEntryPrice, bTradeLong)
 
             While bNextTrade And (lEnterCandleRange > 0)
 

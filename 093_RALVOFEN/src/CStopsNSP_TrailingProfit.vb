@@ -356,7 +356,8 @@ Public Class CStopsNSP_TrailingProfit
       ' Get next long/short trade in the price array (oSignals is sorted by bar #)
       '
       bReturn = oSignals.GetNextTrade(0, lEntryBar, lExitBar, lNextPivot, lPivot, fEntryPrice, bLong)
-      ' Entry bar 0 ends the scan because bar lEntryBar - 1 is read.
+      ' A first trade at entry bar 0 is skipped because bar lEntryBar - 1 is read.
+      If bReturn And lEntryBar = 0 Then bReturn = oSignals.GetNextTrade(lNextPivot, lEntryBar, lExitBar, lNextPivot, lPivot, fEntryPrice, bLong)
       Do While bReturn And lEntryBar > 0
         lTrailStartBar = 0
 
