@@ -19,7 +19,6 @@ Public Class CMeasureRMLT
         Parameter(0) = 20
     End Sub
     
-    Private Bars_Back As Integer
     Private Periods As Integer
     
     Private moDataCache As CCustomDataCache

@@ -25,7 +25,6 @@ Imports VelnoMex
 
     '***********************************************************************
     'local variable(s) to hold property value(s)
-    Private Bars_Back As Integer
     ''' <summary>
     ''' Bar count for the comparison, set through Parameter(0). Bars with a lower index than this
     ''' get no value.

@@ -96,7 +96,8 @@ Public Class CIntrinsicTrendIndSmoothness
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r - 1, 0, afSmooth, anLineColor, _
                               manLineStyle(0), manLineWidth(0), afBot, afTop)
                     nStaleTrend = r
-                ElseIf r = oDP.NumRec - 1 Then
+                End If
+                If r = oDP.NumRec - 1 Then
                     oPlot.PlotFullHistogramWithColors(nStaleTrend, r, 0, afSmooth, anLineColor, _
                               manLineStyle(0), manLineWidth(0), afBot, afTop)
                 End If
