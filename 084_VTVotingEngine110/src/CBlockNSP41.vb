@@ -274,6 +274,7 @@ Imports dao
                 ' after gives mbDirty True.
                 mbDirty = (bAllowShortSave = mbAllowShorts) = False
             End If
+            frmFilter.Dispose()
             '
             '------------------------------------------------------------------
             ' exit
