@@ -271,6 +271,7 @@ Imports VelnoMex
 
     Try
       ofrmBlockConfirmation = New frmBlockConfirmation
+      ofrmBlockConfirmation.BlockReadOnly = BlockReadOnly
       mdelAddParam = delAddParam
       ' The optimizer parameter callback reaches the control only when the caller supplied one.
       If mdelAddParam IsNot Nothing Then
