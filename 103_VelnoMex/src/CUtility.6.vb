@@ -539,9 +539,9 @@ Partial Public Class CUtility
                     Case enuSpreadOperation.Multiplication
                         fValue = fPrice1 * fWt1 * fPrice2 * fWt2
                     Case enuSpreadOperation.DivisionAB
-                        fValue = fPrice1 * fWt1 / fPrice2 * fWt2
+                        fValue = fPrice1 * fWt1 / (fPrice2 * fWt2)
                     Case enuSpreadOperation.DivisionBA
-                        fValue = fPrice2 * fWt2 / fPrice1 * fWt1
+                        fValue = fPrice2 * fWt2 / (fPrice1 * fWt1)
                 End Select
             End If
 
