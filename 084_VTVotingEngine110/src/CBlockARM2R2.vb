@@ -411,11 +411,14 @@ Imports VelnoMex.CStrategyBlockUtils
 
             Dim oADOConn As CADOConnection = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
             oADOConn.Open()
-            ' Only the block's own table is dropped. Any "]" in the ID is doubled so the name
-            ' stays inside the brackets, and a missing table leaves the file unchanged.
-            If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
-            oADOConn.Close()
-            oADOConn.Dispose()
+            Try
+                ' Only the block's own table is dropped. Any "]" in the ID is doubled so the name
+                ' stays inside the brackets, and a missing table leaves the file unchanged.
+                If oADOConn.TableExists(msUniqueID) Then oADOConn.ExecuteNonQuery("DROP TABLE [" & msUniqueID.Replace("]", "]]") & "]")
+            Finally
+                oADOConn.Close()
+                oADOConn.Dispose()
+            End Try
 
         Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
