@@ -9,6 +9,8 @@ Imports VelnoMex.modSignals
 Friend Class ctlBlockARM2R3Probe
     Inherits ZenveLor.ctlBase
 
+    Private moIconStream As IO.Stream
+
     Protected Overrides Sub TranslateForm()
 
         fraArm2R3.Text = TL("Arm2 R3")
@@ -37,12 +39,12 @@ Friend Class ctlBlockARM2R3Probe
 
 
         ' The rule's output text takes precedence. When it is Nothing and this bar has a sign, the
-        ' label keeps its previous text.
+        ' no-match text is shown.
         If Not tARM2Output Is Nothing Then
             lblArm2R3.Text = tARM2Output.skbInfo
         ElseIf nVotedSignal = 0 And nSignal = 0 Then
             lblArm2R3.Text = "No signal."
-        ElseIf Not (nVotedSignal = 0) And nSignal = 0 Then
+        Else
             lblArm2R3.Text = "Unable to find a knowledgebase match."
         End If
 
@@ -51,15 +53,29 @@ Friend Class ctlBlockARM2R3Probe
         ' icon stays.
         If nSignal = 1 Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
+            ReleaseIcon()
             picARM2R3.Image = Image.FromStream(oStream)
+            moIconStream = oStream
         ElseIf nSignal = -1 Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
+            ReleaseIcon()
             picARM2R3.Image = Image.FromStream(oStream)
+            moIconStream = oStream
         ElseIf Not (nVotedSignal = 0) Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
+            ReleaseIcon()
             picARM2R3.Image = Image.FromStream(oStream)
+            moIconStream = oStream
         End If
 
+    End Sub
+
+    Private Sub ReleaseIcon()
+        Dim oOld As Image = picARM2R3.Image
+        picARM2R3.Image = Nothing
+        If oOld IsNot Nothing Then oOld.Dispose()
+        If moIconStream IsNot Nothing Then moIconStream.Dispose()
+        moIconStream = Nothing
     End Sub
 
 
