@@ -126,4 +126,26 @@ Public Class ConnectionTests
         Assert.Equal("BYE", oClient.Answer.GetString(2))
     End Sub
 
+    ''' <summary>
+    ''' A client connection that connects closes the socket its constructor made, and a blocking
+    ''' SendFile of a file that cannot be opened leaves its socket blocking.
+    ''' </summary>
+    <Fact>
+    Public Sub ClientConnectionClosesItsFirstSocketAndStaysBlocking()
+        Dim oListener As New TcpListener(IPAddress.Loopback, 0)
+        oListener.Start()
+        Try
+            Dim oConnection As New CConnection("", CConnection.EndPoint("127.0.0.1", CType(oListener.LocalEndpoint, IPEndPoint).Port))
+            Dim oFirst As Socket = oConnection.Socket
+            oConnection.Connect()
+            Assert.Throws(Of ObjectDisposedException)(Function() oFirst.Available)
+            Assert.True(oConnection.Socket.Blocking)
+
+            Assert.ThrowsAny(Of Exception)(Sub() oConnection.SendFile(IO.Path.Combine(IO.Path.GetTempPath(), "no such file.dat"), False, True, Nothing))
+            Assert.True(oConnection.Socket.Blocking)
+        Finally
+            oListener.Stop()
+        End Try
+    End Sub
+
 End Class

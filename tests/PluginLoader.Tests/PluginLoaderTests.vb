@@ -347,6 +347,38 @@ Public Class PluginLoaderTests
         Assert.Equal(enuStops.enuStopLossPivot, tExit.nSigExit)
     End Sub
 
+    ''' <summary>
+    ''' The same stop, half a point, for a long from bar 1: each bar's stop lies under the box of the
+    ''' bar before, and with a new high on every bar no box is complete, so under that bar's low: 9.5
+    ''' on bar 2, 10.5 on bar 3, which bar 3's low 10.4 crosses.
+    ''' </summary>
+    <Fact>
+    Public Sub TheDarvasStopOfEachBarIsUnderTheBoxOfTheBarBefore()
+        Dim oStop As CStopBase = CVotingEngineLib.CreateStopObject(CStr(modSDK.gcolAllStops("Darvas Box Classic Stop")))
+        oStop.Unit = enuPriceUnit.enuPriceUnitPoints
+        oStop.ParameterValue(0) = 0.5
+        Dim tExit As INSStops.TypeExitInfo
+        tExit.nExitBar = 4
+        oStop.CalculateExit(True, Series(Bar(9.5, 10, 9, 9.8), Bar(10, 11, 10, 10.8), Bar(11, 12, 11, 11.8), Bar(11.5, 12.5, 10.4, 12), Bar(12, 13, 12.2, 12.8)),
+                            New VTIndi110.CIndicatorLib, 1, 10.8, False, Nothing, Nothing, tExit)
+        Assert.Equal(3, tExit.nExitBar)
+        Assert.Equal(10.5F, tExit.fCurrentLossLevel, 3)
+    End Sub
+
+    ''' <summary>
+    ''' 076's box trailing stop has no level before the first complete box (bar 7): a short from bar
+    ''' 2 is not stopped on bars 2 to 4.
+    ''' </summary>
+    <Fact>
+    Public Sub TheDarvasTrailingStopOfAShortWaitsForABox()
+        Dim oStop As CStopBase = CVotingEngineLib.CreateStopObject(CStr(modSDK.gcolAllStops("Darvas Box Trailing Stop")))
+        Dim tExit As INSStops.TypeExitInfo
+        tExit.nExitBar = 4
+        oStop.CalculateExit(False, DarvasBars(), New VTIndi110.CIndicatorLib, 2, 11, False, Nothing, Nothing, tExit)
+        Assert.Equal(4, tExit.nExitBar)
+        Assert.Equal(0, CInt(tExit.nSigExit))
+    End Sub
+
 #End Region
 
 #Region "ETF trader"

@@ -174,4 +174,25 @@ Public Class PluginTests
         Assert.True(oMeasure.Transform(New CMadeSeries(#7/1/2024#, 1440, aafBars), Nothing, 20, False, Now, fValue, fGhost))
         Assert.Equal(2200.0F, fValue, 2)
     End Sub
+
+    ''' <summary>
+    ''' On the same bars: average volume*price at bar 20 is the base-10 log of that mean, 2,200, and
+    ''' money flow's ghost is its value one bar back (the shared ghost setting): closes 14 to 28
+    ''' give 100 * 315 / 15 = 2,100.
+    ''' </summary>
+    <Fact>
+    Public Sub VolumePriceIsTheLogOfTheMeanAndMoneyFlowsGhostIsTheBarBefore()
+        Dim aafBars(20)() As Single
+        For i As Integer = 0 To 20
+            aafBars(i) = Bar(10 + i, 10 + i, 10 + i, 10 + i, 100)
+        Next
+        Dim oDP As New CMadeSeries(#7/1/2024#, 1440, aafBars)
+        Dim fValue, fGhost As Single
+
+        Assert.True(Create(Of CMeasurementBase)(msMeasure, "VTMeasure110.CMeasureAvgVolumePrice").Transform(oDP, Nothing, 20, False, Now, fValue, fGhost))
+        Assert.Equal(CSng(Math.Log10(2200)), fValue, 4)
+        Assert.True(Create(Of CMeasurementBase)(msMeasure, "VTMeasure110.CMeasureMoneyFlow").Transform(oDP, Nothing, 20, True, Now, fValue, fGhost))
+        Assert.Equal(2200.0F, fValue, 2)
+        Assert.Equal(2100.0F, fGhost, 2)
+    End Sub
 End Class

@@ -77,4 +77,32 @@ Public Class ResultsTests
         Assert.True(Single.IsNaN(Vote(oDB, sResultsPath, "MSFT")))
     End Sub
 
+    ''' <summary>
+    ''' A float array saved again shorter is read back, by a new manager, at its new length; deleting
+    ''' an item at one date leaves the item at another date.
+    ''' </summary>
+    <Fact>
+    Public Sub AShorterArrayAndADeletedDateLeaveNoOtherValues()
+        Dim sResultsPath As String = Nothing
+        Dim oDB As DAO.Database = OpenResults(sResultsPath)
+        Dim oMgr As New CResultsMgr(sResultsPath, STRATEGY, oDB)
+        Dim oResult As CVotingResultBase = oMgr.GetResult(STRATEGY, "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+        oResult.SaveFloatArray(enuPeriodicity.enuPeriodDaily, 1, mdDate, "Equity", New Single() {1, 2, 3})
+        oResult.SaveFloatArray(enuPeriodicity.enuPeriodDaily, 1, mdDate, "Equity", New Single() {4, 5})
+        oResult.SaveFloat(enuPeriodicity.enuPeriodDaily, 1, mdDate, "Vote", 1.5F)
+        oResult.SaveFloat(enuPeriodicity.enuPeriodDaily, 1, mdDate.AddDays(1), "Vote", 3.5F)
+        oResult.DeleteItem(enuPeriodicity.enuPeriodDaily, 1, mdDate, "Vote")
+        oResult.Dispose()
+
+        Dim oReader As New CResultsMgr(sResultsPath, STRATEGY, oDB)
+        oResult = oReader.GetResult(STRATEGY, "IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+        Dim afValues() As Single = Nothing
+        Assert.Equal(2, oResult.LoadFloatArray(enuPeriodicity.enuPeriodDaily, 1, mdDate, "Equity", afValues))
+        Assert.Equal({4.0F, 5.0F}, afValues)
+        Dim fVote As Single = Single.NaN
+        oResult.LoadFloat(enuPeriodicity.enuPeriodDaily, 1, mdDate.AddDays(1), "Vote", fVote)
+        Assert.Equal(3.5F, fVote)
+        oResult.Dispose()
+    End Sub
+
 End Class

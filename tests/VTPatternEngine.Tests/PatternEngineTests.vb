@@ -89,6 +89,24 @@ Public Class PatternEngineTests
     End Sub
 
     ''' <summary>
+    ''' Analysed again on a single bar, where the candlesticks find nothing, the symbol keeps none of
+    ''' the patterns the first analysis stored.
+    ''' </summary>
+    <Fact>
+    Public Sub ReanalysisWithoutPatternsDropsTheStoredOnes()
+        NewFolder()
+        SaveSetting("Patterns_Candlesticks", "Enabled", True)
+        Dim oMgr As CPatternManager = StartManager()
+        oMgr.AnalyzePatterns("Stocks", EngulfingSymbol(), Nothing, New CPatternInfo)
+        Assert.Equal(2, oMgr.GetPatternExamples("Engulfing Lines", enuPatternPower.enuPatternPower1, enuPeriodicity.enuPeriodDaily, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+
+        oMgr.AnalyzePatterns("Stocks", New CMadeSymbol(Bars(20, 20.5, 18.5, 19)), Nothing, New CPatternInfo)
+
+        Assert.Equal(0, oMgr.GetPatternExamples("Engulfing Lines", enuPatternPower.enuPatternPower1, enuPeriodicity.enuPeriodDaily, 1, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing))
+        Assert.Equal("", ErrorLog())
+    End Sub
+
+    ''' <summary>
     ''' A long trade from the close of bar 1 (10) to the close of bar 4 (12) earns 20%, over three
     ''' bars of the exchange's 260 trading days a year an APR of 20 * 260 / 3, and its worst
     ''' drawdown is the low of 9 at bar 2, 10% under the entry; a short trade over the same bars
