@@ -3086,7 +3086,7 @@ ErrTrap:
     ''' filters get no script.
     ''' </summary>
     Friend Function SaveAndCompile(ByVal sStrategy As String) As Boolean
-        CleanPartCollection(Path.GetFileNameWithoutExtension(msStrategyPath) & "_" & msUniqueID)
+        CleanPartCollection(NameRoot(msStrategyPath))
         CStrategyManager.DeleteScriptsOfThisBlock(sStrategy, CIDE.ScriptNameFix(NameRoot(msStrategyPath)))
 
         Dim sErrors As String
@@ -3719,7 +3719,8 @@ ErrTrap:
     End Sub
 
     ''' <summary>
-    ''' Drops every path that contains "_" &amp; sNameRoot &amp; "_", ignoring case.
+    ''' Drops every path that contains sNameRoot as script names spell it (CIDE.ScriptNameFix),
+    ''' ignoring case.
     ''' </summary>
     Friend Shared Sub CleanPartCollection(ByVal sNameRoot As String)
         Dim nIndex As Integer
@@ -3731,7 +3732,7 @@ ErrTrap:
             Dim sPath As String
             For nIndex = 0 To colOld.Count - 1
                 sPath = CType(colOld.GetByIndex(nIndex), String)
-                If InStr(sPath, "_" & sNameRoot & "_", CompareMethod.Text) <= 0 Then
+                If InStr(sPath, CIDE.ScriptNameFix(sNameRoot), CompareMethod.Text) <= 0 Then
                     gcolAllfiltersPath.Add(colOld.GetKey(nIndex), colOld.GetByIndex(nIndex))
                 End If
             Next
@@ -3747,7 +3748,7 @@ ErrTrap:
             For nIndex = gcolAllfiltersPath.Count - 1 To 0 Step -1
                 sPath = CType(gcolAllfiltersPath.GetByIndex(nIndex), String)
 
-                If InStr(sPath, "_" & sNameRoot & "_", CompareMethod.Text) > 0 Then
+                If InStr(sPath, CIDE.ScriptNameFix(sNameRoot), CompareMethod.Text) > 0 Then
                     'Is the instance in this strategy?
                     For nCounter = 0 To tErrors.Length - 1
                         If InStr(sPath, tErrors(nCounter).sName, CompareMethod.Text) > 0 Then
