@@ -138,8 +138,8 @@ Public Class CStops_PositionTrailingProfit
 
             ' Entries at record 0 are not processed, matching the lEntryRec check in
             ' CalculateExitEx.
-            While bSuccess
-                If lEntryBar > 0 Then
+            If bSuccess And lEntryBar = 0 Then bSuccess = oSignals.GetNextTrade(lSignalCookie, lEntryBar, lExitBar, lSignalCookie, lBarEval, fEntryPrice, bPriceActivated, aoStopInfo)
+            While bSuccess And lEntryBar > 0
                 Dim tFSInfoActive As INSStops.TypeExitInfo
 
                 tFSInfoActive = New INSStops.TypeExitInfo
@@ -161,7 +161,6 @@ Public Class CStops_PositionTrailingProfit
                 ' Style 1 draws the unarmed segment and style 0 draws the armed segment after it.
                 PlotPolyLine(lEntryBar, tFSInfoActive.nActiveBar, afStopLevels, 1, afXs, afYs, alColors, aafStyles, lPlotMode)
                 PlotPolyLine(tFSInfoActive.nActiveBar, lExitBar, afStopLevels, 0, afXs, afYs, alColors, aafStyles, lPlotMode)
-                End If
 
                 bSuccess = oSignals.GetNextTrade(lSignalCookie, lEntryBar, lExitBar, lSignalCookie, lBarEval, fEntryPrice, bPriceActivated, aoStopInfo)
             End While
@@ -397,7 +396,7 @@ GetProfit:
             ' The gain above entry value becomes the threshold, parameter 0. For example, 1400
             ' minus 1000 gives 400 before unit conversion.
             fThresholdValue = dPositionValue - CTradeStats.PositionValueAtEntry(colPositions)
-            mafParamValue(0) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fThresholdValue)
+            mafParamValue(0) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fThresholdValue, 0)
         Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
         End Try
@@ -429,10 +428,6 @@ GetProfit:
     ''' <summary>
     ''' Used to calculate the param from the offset.
     ''' </summary>
-    Private Function CalculateParamFromOffset(ByVal colPositions As List(Of CPositionInfo), ByVal oDP As CNSDPBase, ByVal lEntryRec As Integer, ByVal fOffset As Single) As Single
-        Return CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffset, 0)
-    End Function
-
     Private Function CalculateParamFromOffset(ByVal colPositions As List(Of CPositionInfo), ByVal oDP As CNSDPBase, ByVal lEntryRec As Integer, ByVal fOffset As Single, ByVal nParamIndex As Integer) As Single
         ' Converts a position-value offset into mnUnit as the inverse of CalculateOffset. For
         ' example, 500 with margin 2000 gives 25 percent.

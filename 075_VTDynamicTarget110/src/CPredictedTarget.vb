@@ -100,13 +100,13 @@ Public Class CPredictedTarget
             bGotSignal = oSignals.GetNextTrade(0, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
 
             ' With no first trade, nothing is drawn. A trade at bar 0 is skipped.
-            If Not bGotSignal Then Exit Sub
+            If bGotSignal And lEntryRec = 0 Then bGotSignal = oSignals.GetNextTrade(lEndExitBar, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
+            If lEntryRec = 0 Then Exit Sub
 
             ' Now loop through the trades, continuing until done:
             Dim bTrade As Boolean
 
             Do While bGotSignal
-                If lEntryRec > 0 Then
                 Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
                         ' Nothing more to do here..
@@ -144,7 +144,6 @@ Public Class CPredictedTarget
 
                 ' One flat line per trade from entry to exit bar, drawn immediately.
                 oPlot.PlotPriceLine(lEntryRec, fProfitLevel, lEndExitBar, fProfitLevel, manLineColor(0), MyBase.LineStyle(0), MyBase.LineWidth(0))
-                End If
 
                 ' The next trade is searched from this trade's exit bar.
                 bGotSignal = oSignals.GetNextTrade(lEndExitBar, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)

@@ -216,9 +216,12 @@ Public Class CStopCustomTarget
             ' For previously opened trade find next closed trade'
             ' lExitRec remains set to the last bar that trade was active in the market.'
             bTradeFound = oSignals.GetNextTrade(0, lEntryRec, lExitRec, nSigEntry, nSigExit, fEntryValue, bIsLong)
-            ' A trade at bar 0 is skipped, which keeps lEntryRec - 1 from indexing bar -1.
+            ' A first trade at bar 0 is skipped. A zero entry bar after that means no trade was
+            ' found. It also keeps lEntryRec - 1 from indexing bar -1.
+            If bTradeFound And lEntryRec = 0 Then bTradeFound = oSignals.GetNextTrade(lExitRec, lEntryRec, lExitRec, nSigEntry, nSigExit, fEntryValue, bIsLong)
+            If lEntryRec = 0 Then Exit Sub
+
             Do While bTradeFound
-                If lEntryRec > 0 Then
                 ' Set entry price  based on mnEntryCalcOption:
                 Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
@@ -270,7 +273,6 @@ Public Class CStopCustomTarget
                 oPlot.PlotPriceLine(lEntryRec, fNextProfitLevel, lExitRec, _
                     fNextProfitLevel, Me.manLineColor(0), _
                      MyBase.LineStyle(0), MyBase.LineWidth(0))
-                End If
 
                 ' keep getting next trade out the door until no further trade is found
                 bTradeFound = oSignals.GetNextTrade(lExitRec, lEntryRec, lExitRec, nSigEntry, nSigExit, fEntryValue, bIsLong)

@@ -99,8 +99,8 @@ Public Class CStopDynamicEights
             bGotSignal = oSignals.GetNextTrade(0, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
             ' An entry at bar 0 is skipped. The entry price options below read bar lEntryRec -
             ' 1.
-            Do While bGotSignal
-                If lEntryRec > 0 Then
+            If bGotSignal And lEntryRec = 0 Then bGotSignal = oSignals.GetNextTrade(lStartBar, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)
+            Do While bGotSignal And (lEntryRec > 0)
                 ' No stop line drawn yet for the current trade:
                 bActive = False
 
@@ -208,7 +208,6 @@ Public Class CStopDynamicEights
                     PlotLine(lLineStart, fLossLevel, lEndExitBar, fLossLevel, 0, afLongLine, afShortLine, alBarCount, anLineStyle, lLineCount)
                 Else
                     PlotLine(lLineStart, fLossLevel, lEndExitBar, fLossLevel, 1, afLongLine, afShortLine, alBarCount, anLineStyle, lLineCount)
-                End If
                 End If
 
                 bGotSignal = oSignals.GetNextTrade(lStartBar, lEntryRec, lEndExitBar, lStartBar, lEndBar, fEntryPrice, bLongTrade)

@@ -252,9 +252,11 @@ Public Class CStopRatioLoss
             'get next trade
             bNextTrade = oSignals.GetNextTrade(0, lEntryBar, nNextExitBar, nNextExitType, lChartIndex, fEntryPrice, bIsLong)
             
-            ' An entry at bar 0 is skipped.
+            ' A first trade at bar 0 is skipped.
+            If bNextTrade And lEntryBar = 0 Then bNextTrade = oSignals.GetNextTrade(nNextExitBar, lEntryBar, nNextExitBar, nNextExitType, lChartIndex, fEntryPrice, bIsLong)
+            If lEntryBar <> 0 Then
+                
                 Do While bNextTrade
-                    If lEntryBar <> 0 Then
                     'Set entry price for stop calculation based on entry calc option
                     Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
@@ -290,11 +292,13 @@ Public Class CStopRatioLoss
                     
                     'plot the stop line
                     oPlot.PlotPriceLine(lEntryBar, fStopPriceLine, nNextExitBar, fStopPriceLine, manLineColor(0), LineStyle(0), LineWidth(0))
-                    End If
+                    
                     
                     'get the next trade signal
                     bNextTrade = oSignals.GetNextTrade(nNextExitBar, lEntryBar, nNextExitBar, nNextExitType, lChartIndex, fEntryPrice, bIsLong)
                 Loop
+                
+            End If
             
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)

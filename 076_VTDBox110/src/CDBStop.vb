@@ -144,8 +144,8 @@ Public Class CDBStop
             ' Trades are walked from record 0. A trade signalled at record 0 is skipped
             ' because the prior bar would be read.
             Dim bSuccess As Boolean = oSignals.GetNextTrade(0, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
-            While bSuccess
-                If lSigRec > 0 Then
+            If bSuccess And lSigRec = 0 Then bSuccess = oSignals.GetNextTrade(lNextRec, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
+            While bSuccess And lSigRec > 0
                 Select Case mnEntryCalcOption
                     Case INSStops.enuEntryCalcOptions.enuEntry
                     Case INSStops.enuEntryCalcOptions.enuOpen
@@ -171,7 +171,6 @@ Public Class CDBStop
                     End If
                     fPrevLevel = fNextLevel
                 Next
-                End If
 
                 bSuccess = oSignals.GetNextTrade(lNextRec, lSigRec, lExitRec, lNextRec, lExitSignal, fEntryValue, bLong)
             End While

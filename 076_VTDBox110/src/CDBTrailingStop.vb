@@ -147,8 +147,8 @@ Public Class CDBTrailingStop
 
             ' Trades entered at bar 0 are skipped, matching CalculateExit, which leaves them
             ' without a stop.
-            Do While bGetNextTrade
-                If nEntryBar > 0 Then
+            If bGetNextTrade And nEntryBar = 0 Then bGetNextTrade = oSignals.GetNextTrade(nCount, nEntryBar, nExitBar, nCount, nSignalId, 0, bLong)
+            Do While bGetNextTrade And nEntryBar > 0
 
                 'Loop through each bar that has a stop, if the level changes from the day before,
                 'draw a line, otherwise keep trailing
@@ -204,8 +204,6 @@ Public Class CDBTrailingStop
                 If fLCurStop = fLNextStop Then
                     oPlot.PlotPriceLine(lStartBar, fLNextStop, nExitBar, fLNextStop, _
                             manLineColor(0), manLineStyle(0), manLineWidth(0))
-                End If
-
                 End If
 
                 ' nCount from the previous call is the start position for finding the next trade.
