@@ -330,7 +330,6 @@ Partial Public Class CBlockFulcrum
     Finally
       If oIni IsNot Nothing Then oIni.Dispose()
       If oADOSysConn IsNot Nothing Then
-        If oADOSysConn.State <> ConnectionState.Closed Then oADOSysConn.Close()
         oADOSysConn.Dispose()
         oADOSysConn = Nothing
       End If
@@ -378,10 +377,7 @@ Partial Public Class CBlockFulcrum
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
     Finally
       If oIni IsNot Nothing Then oIni.Dispose()
-      If oADOSysConn IsNot Nothing Then
-        If oADOSysConn.State <> ConnectionState.Closed Then oADOSysConn.Close()
-        oADOSysConn.Dispose()
-      End If
+      If oADOSysConn IsNot Nothing Then oADOSysConn.Dispose()
     End Try
   End Sub
 
@@ -590,7 +586,7 @@ Partial Public Class CBlockFulcrum
 
   Public Overrides Sub SetBlocks(ByVal sBaseStrategy As String, ByVal asBaseUniqueID() As String, ByVal asStrategy() As String, ByVal asUniqueID() As String, ByVal nIndex As Integer, ByVal bSaveSettings As Boolean)
     Dim sNativeStack As String = String.Empty
-    Dim sSaveUniqueID As String = msUniqueID
+    Dim sSaveUniqueID As String = msUniqueID 'backup unique id and reset later
     Try
       Dim sStrategy As String, sStrategyPath As String, oADOSysConn As CADOConnection, sUniqueID As String
       Dim oIni As CIni, sScriptName As String
@@ -607,8 +603,6 @@ Partial Public Class CBlockFulcrum
       sStrategyPath = AppPath & "\Strategies\" & sStrategy & ".ots"
       oADOSysConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sStrategyPath, "")
 
-      'backup unique id and reset later
-      sSaveUniqueID = msUniqueID
       msUniqueID = sUniqueID
 
       ' base hierarchy holds the empty VBA block for strategies - read block-level VBA code

@@ -425,10 +425,7 @@ Partial Public Class CBlockTradePlans
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         Finally
             If Not oIni Is Nothing Then oIni.Dispose()
-            If Not oConn Is Nothing Then
-                If oConn.State <> ConnectionState.Closed Then oConn.Close()
-                oConn.Dispose()
-            End If
+            If Not oConn Is Nothing Then oConn.Dispose()
         End Try
 
     End Sub
@@ -494,10 +491,7 @@ Partial Public Class CBlockTradePlans
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         Finally
             If Not oIni Is Nothing Then oIni.Dispose()
-            If Not oConn Is Nothing Then
-                If oConn.State <> ConnectionState.Closed Then oConn.Close()
-                oConn.Dispose()
-            End If
+            If Not oConn Is Nothing Then oConn.Dispose()
         End Try
 
     End Sub
@@ -663,10 +657,7 @@ Partial Public Class CBlockTradePlans
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         Finally
-            If Not oConn Is Nothing Then
-                If oConn.State <> ConnectionState.Closed Then oConn.Close()
-                oConn.Dispose()
-            End If
+            If Not oConn Is Nothing Then oConn.Dispose()
         End Try
 
     End Sub

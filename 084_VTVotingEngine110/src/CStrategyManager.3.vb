@@ -284,10 +284,8 @@ Partial Public Class CStrategyManager
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, False)
     Finally
-      If oADOConn Is Nothing AndAlso oConnection IsNot Nothing Then
-        If oConnection.State <> ConnectionState.Closed Then oConnection.Close()
-        oConnection.Dispose()
-      End If
+      ' A wrapped connection of the caller is left open: CADOConnection.Dispose leaves it alone.
+      If oConnection IsNot Nothing Then oConnection.Dispose()
     End Try
 
     Return bReturn

@@ -105,6 +105,13 @@ namespace OleDb
             if (Db != null) { Db.Dispose(); Db = null; }
         }
 
+        // As the real provider's, Dispose closes the connection (DbConnection's own Dispose does not).
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) Close();
+            base.Dispose(disposing);
+        }
+
         internal JetDb Jet { get { if (Db == null) throw new InvalidOperationException("The connection is not open."); return Db; } }
 
         public override void ChangeDatabase(string databaseName) { throw new NotSupportedException(); }
