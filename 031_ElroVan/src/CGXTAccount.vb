@@ -378,9 +378,7 @@ Public Class CGXTAccount
                 'Create a new (closed) position
                 oClosedPosition = New CGXTPosition(oPosition.CreateMsg(True, True, True, False), CFixServer.enuCreationSource.enuFixMessage, oPosition.FuturesInfo)
                 oClosedPosition.ResetExecutionReports()
-                For Each oOrder In oClosedPosition.Orders.Values
-                    oClosedPosition.RemoveOrder(oOrder)
-                Next
+                oClosedPosition.ClearOrders()
                 oClosedPosition.Quantity = 0
                 ' The index is colClosed.Count across all symbols, so numbering continues from one
                 ' symbol to the next. For example, Hist0 and Hist1 for the first symbol, then
@@ -398,9 +396,7 @@ Public Class CGXTAccount
                         colClosed.Add(oClosedPosition.HistoricalID, oClosedPosition)
                         oClosedPosition = New CGXTPosition(oPosition.CreateMsg(True, True, True, False), CFixServer.enuCreationSource.enuFixMessage, oPosition.FuturesInfo)
                         oClosedPosition.ResetExecutionReports()
-                        For Each oOrder In oClosedPosition.Orders.Values
-                            oClosedPosition.RemoveOrder(oOrder)
-                        Next
+                        oClosedPosition.ClearOrders()
                         oClosedPosition.Quantity = 0
                         oClosedPosition.HistoricalID = oClosedPosition.Symbol & "-" & oClosedPosition.Account & "-Hist" & colClosed.Count
                     End If

@@ -983,6 +983,15 @@ Public Class CGXTPosition
         End Try
     End Sub
 
+    Public Sub ClearOrders()
+        Me.moLockOrders.EnterWriteLock()
+        Try
+            mcolOrders.Clear()
+        Finally
+            Me.moLockOrders.ExitWriteLock()
+        End Try
+    End Sub
+
     Public Function OrderExists(ByVal sOrderID As String) As Boolean
         Const ksMETHOD As String = "OrderExists"
         Dim sBuffer As String = String.Empty

@@ -376,7 +376,7 @@ Partial Public Class CMessage8_ExecutionReport
             Dim sNativeError As String = String.Empty
             Try
                 ' For non-options this returns 0 without reading field 202. For options the field
-                ' has no default and must hold a number for CDbl.
+                ' has no default and must hold a number (parsed with goUSCulture).
                 If Me.SecurityType = "OPT" Then
                     OptStrikePrice = Double.Parse(Me.GetField("202"), goUSCulture)
                 Else

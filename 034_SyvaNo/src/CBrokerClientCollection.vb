@@ -40,6 +40,15 @@ Public Class CBrokerClientCollection
 		oldBroker = Nothing
 	End Sub
 
+	''' <summary>
+	''' Disposes every client before Clear empties the collection.
+	''' </summary>
+	Protected Overrides Sub OnClear()
+		For Each oBroker As ZenveLor.IBrokerClient In Clients
+			If oBroker IsNot Nothing Then oBroker.Dispose()
+		Next
+	End Sub
+
 	Protected Overrides Function OnGet(ByVal oKey As Object, ByVal oCurrentValue As Object) As Object
 		Return oCurrentValue
 	End Function
@@ -57,11 +66,7 @@ Public Class CBrokerClientCollection
 	End Sub
 
 	Private Sub ClearClients() Implements ZenveLor.IBrokerClientCollection.ClearClients
-        ' DictionaryBase.Clear goes through OnClear, not OnRemove, so the clients are disposed here
-        ' before the entries are cleared.
-        For Each oBroker As ZenveLor.IBrokerClient In Clients
-            If oBroker IsNot Nothing Then oBroker.Dispose()
-        Next
+        ' DictionaryBase.Clear goes through OnClear, not OnRemove; OnClear disposes the clients.
         Clear()
 	End Sub
 

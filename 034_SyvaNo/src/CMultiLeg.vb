@@ -120,9 +120,7 @@ Public Class CMultiLeg
         mfQuantity = oMultiLegSource.Quantity
 
         If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
-            If moOption Is Nothing OrElse moOption Is oMultiLegSource.OptionContract Then
-                moOption = New COption
-            End If
+            moOption = New COption
             moOption.CopyProperties(oMultiLegSource.OptionContract)
         End If
     End Sub

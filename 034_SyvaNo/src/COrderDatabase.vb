@@ -397,7 +397,6 @@ Public Class COrderDatabase : Implements IDisposable
             ' after Update, since closing a BinaryWriter also closes its stream.
             VelnoMex.CDBUtils.AppendBinaryData(stream, rsDest.Fields("OrderData"))
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
-            writer.Close()
         End If
         Finally
             If writer IsNot Nothing Then writer.Close()
@@ -441,7 +440,6 @@ Public Class COrderDatabase : Implements IDisposable
         rsDest.Fields("AccountName").Value = oOrder.AccountName
         VelnoMex.CDBUtils.AppendBinaryData(stream, rsDest.Fields("OrderData"))
         rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
-        writer.Close()
         Finally
             If writer IsNot Nothing Then writer.Close()
             If rsDest.EditMode <> dao.EditModeEnum.dbEditNone Then rsDest.CancelUpdate()
@@ -482,7 +480,6 @@ Public Class COrderDatabase : Implements IDisposable
             ' With Force False, the update fails if another user changed the row after Edit,
             ' instead of overwriting that change.
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
-            writer.Close()
         End If
         Finally
             If writer IsNot Nothing Then writer.Close()
@@ -523,7 +520,6 @@ Public Class COrderDatabase : Implements IDisposable
             rsDest.Fields("AccountName").Value = oOrder.AccountName
             VelnoMex.CDBUtils.AppendBinaryData(stream, rsDest.Fields("OrderData"))
             rsDest.Update(dao.UpdateTypeEnum.dbUpdateRegular, False)
-            writer.Close()
         End If
         Finally
             If writer IsNot Nothing Then writer.Close()

@@ -543,17 +543,14 @@ Public Class CPositionDatabase
         Try
             If oTradePlanManager.IsBasketTrade(sBroker, oPosition) Then
                 oPositionMgr.Grouping = "BASKET:" & oTradePlanManager.GetBasketID(sBroker, oPosition)
-                ' Replaces any earlier row for the same key.
-                RemoveOpenPositionGrouping(oPositionMgr)
-                InsertOpenPositionGrouping(oPositionMgr)
             ElseIf oTradePlanManager.IsThrottleTrade(sBroker, oPosition) Then
                 oPositionMgr.Grouping = "THROTTLE:" & oTradePlanManager.GetThrottleID(sBroker, oPosition)
-                RemoveOpenPositionGrouping(oPositionMgr)
-                InsertOpenPositionGrouping(oPositionMgr)
             Else
                 oPositionMgr.Grouping = ""
-                RemoveOpenPositionGrouping(oPositionMgr)
             End If
+            ' Replaces any earlier row for the same key; an empty grouping leaves no row.
+            RemoveOpenPositionGrouping(oPositionMgr)
+            If oPositionMgr.Grouping <> "" Then InsertOpenPositionGrouping(oPositionMgr)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sNativeExceptionInfo, False)
