@@ -82,8 +82,6 @@ Partial Public Class CPaperClient
                     UpdateAccount(oAccount, True)
                 End If
             End If
-            oFrm.Dispose()
-            oFrm = Nothing
         Catch oErr As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrorInfo)
             LogError(oErr, Err.Number, Err.Description, oErr.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, True) 'V2.1.8
         Finally

@@ -93,7 +93,6 @@ Module modPatternSystemUtils
                                 Exit Do
                             Else
                                 iRtn = iRtn + 1
-                                If iRtn <= UBound(atPatternResults) Then nStartRec = oDP.FindRecordByDate(atPatternResults(iRtn).dStartDate)
                                 bRetVal = False
                             End If
                         Loop

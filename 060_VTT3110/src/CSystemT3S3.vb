@@ -187,12 +187,8 @@ Public Class CSystemT3S3
             ' the previous ratio is kept.
             If fSD <> 0 Then
                 fRS = fSU / fSD
-                afStdRSI(lRec) = 100 - 100 / (1 + fRS)
-            ElseIf fSU <> 0 Then
-                afStdRSI(lRec) = 100
-            Else
-                afStdRSI(lRec) = 100 - 100 / (1 + fRS)
             End If
+            afStdRSI(lRec) = CSng(IIf(fSD = 0 AndAlso fSU <> 0, 100, 100 - 100 / (1 + fRS)))
 
         Next lRec
 

@@ -67,9 +67,10 @@ Public Class CSystemOpenGap
                 ' PrevClose on daily data never reads record -1. A down bar on a gap-up day gives
                 ' SignalKey2. And does not short-circuit, so DailyOpen and PrevClose run for every
                 ' bar.
-                If adClose(nR) < adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) > modGapTraderUtils.PrevClose(oDP, nR) And modGapTraderUtils.PrevClose(oDP, nR) > 0 And afAfterSession(nR) = 0 Then
+                Dim fPrevClose As Single = modGapTraderUtils.PrevClose(oDP, nR)
+                If adClose(nR) < adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) > fPrevClose And fPrevClose > 0 And afAfterSession(nR) = 0 Then
                     Call oSignals.AddSignal(enuSignals.enuSignalsShort, nR)
-                ElseIf adClose(nR) > adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) < modGapTraderUtils.PrevClose(oDP, nR) And afAfterSession(nR) = 0 Then
+                ElseIf adClose(nR) > adOpen(nR) And modGapTraderUtils.DailyOpen(oDP, nR) < fPrevClose And afAfterSession(nR) = 0 Then
                     ' Mirror case: an up bar on a gap-down day.
                     Call oSignals.AddSignal(enuSignals.enuSignalsLong, nR)
                 End If

@@ -102,9 +102,9 @@ Inherits ZenveLor.CMeasurementBase
 		Try
 			fValue = 0
 
-			' Records 0 and 1 never get a value. fValue is zeroed first, so every failed exit
-			' leaves 0 behind.
-			If lRec <= 1 Then
+			' Records 0 and 1, and records before mnNumBars, never get a value. fValue is zeroed
+			' first, so every failed exit leaves 0 behind.
+			If lRec <= 1 OrElse lRec < mnNumBars Then
 				Transform = False
 				Exit Function
 			End If
@@ -114,10 +114,6 @@ Inherits ZenveLor.CMeasurementBase
 			' Bars before the last one, and every bar on a non-minute chart, use the plain earlier
 			' close. Only the last minute bar, which may still be forming, takes the other branch.
 			If (lRec < (oDP.NumRec - 1)) Or (oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
-				If lRec - mnNumBars < 0 Then
-					Transform = False
-					Exit Function
-				End If
 				fClosePreceding = oDP.Close(lRec - mnNumBars)
 			Else
 				' The branch below also reads the close at lRec - mnNumBars - 1, so that index

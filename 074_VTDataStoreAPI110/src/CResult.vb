@@ -523,9 +523,6 @@ Friend Class CResult
             mrsData.Fields("DataBlob").Value = CType(moMemoryStream.GetBuffer(), Byte())
             mrsData.Update(, False)
 
-        Catch ex As Exception
-            Throw
-
         Finally
             moMemoryStream.Close()
 

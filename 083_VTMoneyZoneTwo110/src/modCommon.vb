@@ -456,14 +456,12 @@ Public Module modCommon
             Return (False)
         End If
 
-        ' With unused slots left, the arrays are trimmed so that their length equals the
-        ' signal count. Callers loop over anARMRec.Length.
-        If nSignalCount < anARMRec.Length Then
-            ReDim Preserve anARMRec(nSignalCount - 1)
-            ReDim Preserve anSignalRec(nSignalCount - 1)
-            ReDim Preserve afTrigger(nSignalCount - 1)
-            ReDim Preserve afCushionValue(nSignalCount - 1)
-        End If
+        ' The arrays are trimmed so that their length equals the signal count. Callers loop over
+        ' anARMRec.Length.
+        ReDim Preserve anARMRec(nSignalCount - 1)
+        ReDim Preserve anSignalRec(nSignalCount - 1)
+        ReDim Preserve afTrigger(nSignalCount - 1)
+        ReDim Preserve afCushionValue(nSignalCount - 1)
 
         Return (True)
     End Function
