@@ -1162,9 +1162,8 @@ Partial Public Class CBlockConsensus
     Public Overrides Sub SetBlocks(ByVal sBaseStrategy As String, ByVal asBaseUniqueID() As String, ByVal asStrategy() As String, ByVal asUniqueID() As String, ByVal nIndex As Integer, ByVal bSaveSettings As Boolean)
         Const sPROCEDURE As String = "SetBlocks"
         Dim sNativeStack As String = String.Empty
-        Dim sUniqueID As String
-        Dim sPath As String
-        Dim bRestore As Boolean
+        Dim sUniqueID As String = msUniqueID
+        Dim sPath As String = msStrategyPath
 
         Try
             Dim sStrategyName As String
@@ -1191,9 +1190,6 @@ Partial Public Class CBlockConsensus
             sTestPath = AppPath & "\Strategies\" & sStrategyName & ".ots"
 
             'Load matrices into the block:
-            sUniqueID = msUniqueID
-            sPath = msStrategyPath
-            bRestore = True
             ' The swap must come before LoadInputs and the CIni below, which read msUniqueID and
             ' msStrategyPath.
             msUniqueID = sConsensusID
@@ -1281,10 +1277,8 @@ Partial Public Class CBlockConsensus
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         Finally
-            If bRestore Then
-                msUniqueID = sUniqueID
-                msStrategyPath = sPath
-            End If
+            msUniqueID = sUniqueID
+            msStrategyPath = sPath
         End Try
     End Sub
 

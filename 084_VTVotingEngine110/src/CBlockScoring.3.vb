@@ -654,9 +654,6 @@ Partial Public Class CBlockScoring
                 Next
             Next
 
-            oConn.Close()
-            oConn.Dispose()
-
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         Finally

@@ -612,11 +612,6 @@ Partial Public Class CBlockScoring
       ' becomes AppPath\Strategies\Alpha.ots, while "Beta.OTS" is kept as is.
       sStrategyPath = AppPath() & "\Strategies\" & sStrategy & CStr(IIf(Right(LCase(sStrategy), 4) = ".ots", "", ".ots"))
 
-      sStrategyPathBak = msStrategyPath
-
-
-
-
       Dim oADOConn As CADOConnection
       ' The block temporarily takes on the other strategy's path and ID, so the loads below read
       ' that block's tables. Both values are restored further down.

@@ -242,15 +242,12 @@ Partial Public Class CDP
         Dim dLow As Single
         Dim dClose As Single
         Dim lVolume As Single
-        Dim lBar As Integer = -1
         Dim lCount As Integer
-        Dim dSevenDays As TimeSpan
 
 
         If moPeriod.Periodicity <> enuPeriodicity.enuPeriodWeekly Then Return Nothing
         If nPeriodicity <> enuPeriodicity.enuPeriodMonthly Then Return Nothing
 
-        dSevenDays = New TimeSpan(7, 0, 0, 0)
         oChildDP = New CDP()
 
         ' The trade period comes from moDPMgr with no offset, unlike CreateChildDP.
@@ -282,7 +279,6 @@ Partial Public Class CDP
                 dHigh = mafHigh(lCount)
                 dLow = mafLow(lCount)
                 lVolume = mafVolume(lCount)
-                lBar = lCount
             Else
                 '''' Adding onto an existing child bar
                 If mafHigh(lCount) > dHigh Then
@@ -304,7 +300,6 @@ Partial Public Class CDP
                 '''' Last bar of week
                 Call oChildDP.AddBar(madDate(lCount), malTBO(lCount), dOpen, dHigh, dLow, dClose, lVolume, 0, False)
                 dOpen = Single.NaN
-                lBar = -1
             End If
 
         Next lCount
@@ -315,7 +310,6 @@ Partial Public Class CDP
             ''''' Last week was not completed
             '''' Last bar of week
             Call oChildDP.AddBar(madDate(lCount - 1), malTBO(lCount - 1), dOpen, dHigh, dLow, dClose, lVolume, 0, False)
-            lBar = -1
         End If
 
         Call oChildDP.ResizeArrays(True, oChildDP.NumRec)

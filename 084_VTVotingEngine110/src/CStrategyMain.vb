@@ -951,11 +951,12 @@ Public Class CStrategyMain
                 End If
 
                 'save
-                If oNewStartegyTree.CompareTo(oNewTree) <> 0 OrElse bDoSave Then
+                Dim bTreeChanged As Boolean = oNewStartegyTree.CompareTo(oNewTree) <> 0
+                If bTreeChanged OrElse bDoSave Then
                     ' Settings of removed blocks are deleted, and the settings date is bumped,
                     ' only when the tree itself changed, not when only the setup or chart
                     ' template changed.
-                    If oNewStartegyTree.CompareTo(oNewTree) <> 0 Then
+                    If bTreeChanged Then
                         CleanupSettings(oNewTree, oNewStartegyTree, sStrategyPath) ' Cleanup
                         oNewStartegyTree.mdSettingsDate = Now
                     End If

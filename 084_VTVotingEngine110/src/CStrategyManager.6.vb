@@ -72,11 +72,10 @@ Partial Public Class CStrategyManager
             ' supplied.
             If oDB Is Nothing Then
                 oDBLocal = goDBEngine.OpenDatabase(msProfilePath, False, False, Nothing)
-                oIni = New CIni(msProfilePath, msUniqueID, "", oDBLocal)
             Else
                 oDBLocal = oDB
-                oIni = New CIni(msProfilePath, msUniqueID, "", oDBLocal)
             End If
+            oIni = New CIni(msProfilePath, msUniqueID, "", oDBLocal)
 
             ' The version check runs before any setting is read.
             CheckVersion(oIni)

@@ -549,13 +549,8 @@ Partial Public Class CStrategyManager
 
                     If Not bValid Then
 
-                        ' The snapshot is taken once, before any stops run. Every
-                        ' rejection restores its record range from this copy, which undoes
-                        ' what the stops wrote into anVoteStatus.
-                        If anSignalList Is Nothing Then
-                            ReDim anSignalList(anVoteStatus.Length - 1)
-                            anVoteStatus.CopyTo(anSignalList, 0)
-                        End If
+                        ' Every rejection restores its record range from the snapshot taken
+                        ' before the stops ran, which undoes what the stops wrote into anVoteStatus.
 
                         If nSigList > 0 Then
                             ' The last emitted vote entry is masked with the same constant

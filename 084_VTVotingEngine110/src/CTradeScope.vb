@@ -820,7 +820,8 @@ Partial Public Class CTradeScope
 
         nSample = manBins(mnNumVariables)
 
-        sCriteria = "SELECT High, Low FROM [" & IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE & "] WHERE "
+        Dim sTable As String = IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE
+        sCriteria = "SELECT High, Low FROM [" & sTable & "] WHERE "
 
         If bUseLookup Then
             sCriteria &= " Symbol = '" & VelnoMex.modDBUtils.SQLFixup(sSymbol) & "' AND "
@@ -879,8 +880,8 @@ Partial Public Class CTradeScope
             oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
             oConn.Open()
 
-            If oConn.TableExists(IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE) Then
-                oData = oConn.GetDataTable(sCriteria, IIf(mbStrategy, msName & "_", "") & CTradeScope.DATA_TABLE)
+            If oConn.TableExists(sTable) Then
+                oData = oConn.GetDataTable(sCriteria, sTable)
 
                 If Not oData Is Nothing Then
 

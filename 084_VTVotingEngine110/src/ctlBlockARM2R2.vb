@@ -222,17 +222,7 @@ Friend Class ctlBlockARM2R2
             optFutures60.Checked = (matFutures(nIndex).nIndex = 2)
             optFutures65.Checked = (matFutures(nIndex).nIndex = 1)
 
-            If Not mbSemaphore Then
-                Try
-                    mbSemaphore = True
-                    SetKBValue(txtFuturesMinAdv, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinAdvisor)
-                    SetKBValue(txtFuturesMinHits, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinHits)
-                    SetKBValue(txtFuturesMinDev, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinDeviation)
-                    SetKBValue(txtFuturesMinRewRisk, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinRewardRisk)
-                Finally
-                    mbSemaphore = False
-                End Try
-            End If
+            ShowFuturesKBValues(nIndex)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
@@ -268,21 +258,24 @@ Friend Class ctlBlockARM2R2
                     matFutures(nIndex).nIndex = 1
             End Select
 
-            If Not mbSemaphore Then
-                Try
-                    mbSemaphore = True
-                    SetKBValue(txtFuturesMinAdv, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinAdvisor)
-                    SetKBValue(txtFuturesMinHits, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinHits)
-                    SetKBValue(txtFuturesMinDev, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinDeviation)
-                    SetKBValue(txtFuturesMinRewRisk, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinRewardRisk)
-                Finally
-                    mbSemaphore = False
-                End Try
-            End If
+            ShowFuturesKBValues(nIndex)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, True)
         Finally
+        End Try
+    End Sub
+
+    Private Sub ShowFuturesKBValues(ByVal nIndex As Integer)
+        If mbSemaphore Then Exit Sub
+        Try
+            mbSemaphore = True
+            SetKBValue(txtFuturesMinAdv, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinAdvisor)
+            SetKBValue(txtFuturesMinHits, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).nMinHits)
+            SetKBValue(txtFuturesMinDev, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinDeviation)
+            SetKBValue(txtFuturesMinRewRisk, matFutures(nIndex).atKBLookup(matFutures(nIndex).nIndex).fMinRewardRisk)
+        Finally
+            mbSemaphore = False
         End Try
     End Sub
 

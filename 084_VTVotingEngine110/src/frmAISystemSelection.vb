@@ -367,14 +367,9 @@ Friend Class frmAISystemSelection
 
     Private Function ValidateInput() As Boolean
 
-        If Len(Trim(txtTolerance.Text)) > 0 Then
-            ' CInt rounds, so "-0.4" passes as 0 and "2.5" becomes 2. An empty box is
-            ' rejected.
-            If (Not IsNumeric(Trim(txtTolerance.Text))) OrElse CInt(txtTolerance.Text) < 0 Then
-                MsgBox(ZenveLor.modLocalize.TL("The tolerance value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation)
-                Exit Function
-            End If
-        Else
+        ' CInt rounds, so "-0.4" passes as 0 and "2.5" becomes 2. An empty box is rejected,
+        ' since IsNumeric("") is False.
+        If (Not IsNumeric(Trim(txtTolerance.Text))) OrElse CInt(txtTolerance.Text) < 0 Then
             MsgBox(ZenveLor.modLocalize.TL("The tolerance value needs to be a non-negative numeric value!"), MsgBoxStyle.Exclamation)
             Exit Function
         End If
