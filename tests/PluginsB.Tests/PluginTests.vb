@@ -158,20 +158,25 @@ Public Class PluginTests
         Assert.Empty(SignalsOf(oSignals))
     End Sub
 
+    ''' <summary>21 daily bars from 7/1/2024, bar i flat at 10 + i on a volume of 100.</summary>
+    Private Shared Function RisingBars() As CMadeSeries
+        Dim aafBars(20)() As Single
+        For i As Integer = 0 To 20
+            aafBars(i) = Bar(10 + i, 10 + i, 10 + i, 10 + i, 100)
+        Next
+        Return New CMadeSeries(#7/1/2024#, 1440, aafBars)
+    End Function
+
     ''' <summary>
     ''' Money flow at bar 20 is the mean of close times volume over the 15 bars before it: closes 15
     ''' to 29 on volumes of 100 give 100 * 330 / 15 = 2,200.
     ''' </summary>
     <Fact>
     Public Sub MoneyFlowIsTheMeanOfCloseTimesVolumeOverThePeriodsBefore()
-        Dim aafBars(20)() As Single
-        For i As Integer = 0 To 20
-            aafBars(i) = Bar(10 + i, 10 + i, 10 + i, 10 + i, 100)
-        Next
         Dim oMeasure As CMeasurementBase = Create(Of CMeasurementBase)(msMeasure, "VTMeasure110.CMeasureMoneyFlow")
         Dim fValue, fGhost As Single
 
-        Assert.True(oMeasure.Transform(New CMadeSeries(#7/1/2024#, 1440, aafBars), Nothing, 20, False, Now, fValue, fGhost))
+        Assert.True(oMeasure.Transform(RisingBars(), Nothing, 20, False, Now, fValue, fGhost))
         Assert.Equal(2200.0F, fValue, 2)
     End Sub
 
@@ -182,11 +187,7 @@ Public Class PluginTests
     ''' </summary>
     <Fact>
     Public Sub VolumePriceIsTheLogOfTheMeanAndMoneyFlowsGhostIsTheBarBefore()
-        Dim aafBars(20)() As Single
-        For i As Integer = 0 To 20
-            aafBars(i) = Bar(10 + i, 10 + i, 10 + i, 10 + i, 100)
-        Next
-        Dim oDP As New CMadeSeries(#7/1/2024#, 1440, aafBars)
+        Dim oDP As CMadeSeries = RisingBars()
         Dim fValue, fGhost As Single
 
         Assert.True(Create(Of CMeasurementBase)(msMeasure, "VTMeasure110.CMeasureAvgVolumePrice").Transform(oDP, Nothing, 20, False, Now, fValue, fGhost))

@@ -48,11 +48,7 @@ Public Class BlockTests
         tSettings.dBTEndDate = oDP.Date(oDP.NumRec - 1)
         oConfirm.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals, Nothing, Nothing)
 
-        Dim anSig(), anRec() As Integer
-        Dim anLong(), anShort() As Short
-        Assert.Equal(1, oSignals.VotedSignals(enuPeriodicity.enuPeriodDaily, 1, anSig, anRec, anLong, anShort))
-        Assert.Equal(enuSignals.enuSignalsLong, CType(anSig(0) And &HF, enuSignals))
-        Assert.Equal(5, anRec(0))
+        Assert.Equal("enuSignalsLong@5", StrategyTests.Voted(oSignals))
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 

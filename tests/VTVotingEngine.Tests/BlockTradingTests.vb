@@ -28,9 +28,7 @@ Public Class BlockTradingTests
         oRank.LoadSettings(sStrategy, "", "", "")
 
         Dim oV1 As New CVotingSignals("V1", True, False, False, 0)
-        Dim oSystems As New CVotingSignals("Systems", False, True, False, 0)
-        oSystems.AddSystem(enuPeriodicity.enuPeriodDaily, 1, "A", True, False, 0, 2, {enuSignals.enuSignalsLong, enuSignals.enuSignalsLong}, {2, 7})
-        oSystems.AddSystem(enuPeriodicity.enuPeriodDaily, 1, "B", True, False, 0, 2, {enuSignals.enuSignalsLong, enuSignals.enuSignalsLong}, {3, 8})
+        Dim oSystems As CVotingSignals = StrategyTests.SystemsSignals()
         Dim oN1 As New CVotingSignals("N1", False, False, False, 0)
         Dim oN2 As New CVotingSignals("N2", False, False, False, 0)
         Dim oSignals As CVotingSignalsBase = New CVotingSignals("Rank", True, True, False, 4)

@@ -25,7 +25,7 @@ Public Class StrategyTests
     ''' The signals of two made systems on MADE, as the systems block hands them on: A goes long
     ''' on bars 2 and 7, B on bars 3 and 8.
     ''' </summary>
-    Private Shared Function SystemsSignals() As CVotingSignals
+    Friend Shared Function SystemsSignals() As CVotingSignals
         Dim oSignals As New CVotingSignals("Systems", False, True, False, 0)
         Dim anSigA() As Integer = {enuSignals.enuSignalsLong, enuSignals.enuSignalsLong}
         Dim anRecA() As Integer = {2, 7}
@@ -44,7 +44,7 @@ Public Class StrategyTests
         Return oSignals
     End Function
 
-    Private Shared Function Voted(ByVal oSignals As CVotingSignalsBase) As String
+    Friend Shared Function Voted(ByVal oSignals As CVotingSignalsBase) As String
         Dim anSig(), anRec() As Integer
         Dim anLong(), anShort() As Short
         Dim n As Integer = oSignals.VotedSignals(enuPeriodicity.enuPeriodDaily, 1, anSig, anRec, anLong, anShort)
