@@ -491,8 +491,8 @@ Friend Class frmBlockConsensus
         oStopNPP = moStopNPP
         nTargetType = mnTargetType
         bRetrain = mbRetrain
-        ' CSng parses with the current culture. A blank cutoff passes ValidateInput, but it cannot
-        ' be converted here.
+        ' CSng parses with the current culture. ValidateInput rejects a blank cutoff, so the text
+        ' can be converted here.
         fLongCutoff = CSng(txtLongCutoff.Text)
         fShortCutoff = CSng(txtShortCutoff.Text)
         oLongMatrix = moLongMatrix
@@ -537,7 +537,7 @@ Friend Class frmBlockConsensus
 
 	''' <summary>
 	''' Returns False, with a message, when the text is not numeric or when a Score cutoff is
-	''' outside 0 to 100. A blank cutoff passes. Once the text is numeric, a Target filter (index 1)
+	''' outside 0 to 100. A blank cutoff counts as not numeric. Once the text is numeric, a Target filter (index 1)
 	''' skips the range check and takes any number.
 	''' </summary>
 	Private Function ValidateInput(ByVal bLong As Boolean) As Boolean
@@ -548,6 +548,10 @@ Friend Class frmBlockConsensus
 			sCutoff = Trim(txtLongCutoff.Text)
 		Else
 			sCutoff = Trim(txtShortCutoff.Text)
+		End If
+		If Len(sCutoff) = 0 Then
+			MsgBox(TL("The " & CStr(IIf(bLong, "long", "short")) & " filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+			Exit Function
 		End If
 		If Len(sCutoff) > 0 Then
 			If IsNumeric(sCutoff) = False Then
@@ -584,6 +588,7 @@ Friend Class frmBlockConsensus
         oConn.Open()
 		moLongMatrix.CheckMatrixExistance(oConn, msUniqueID, bExists, bMDExists)
 		oConn.Close()
+		oConn.Dispose()
 		bAnyExists = bExists Or bMDExists
 
 		' The label is centred over the plot unless a matrix exists and the run was not data
