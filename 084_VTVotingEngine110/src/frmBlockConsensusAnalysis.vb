@@ -305,7 +305,7 @@ Friend Class frmBlockConsensusAnalysis
         Dim nddInputID As Integer
         Dim iRes As MsgBoxResult
         Dim sMsg As String
-        Dim oConn As VelnoMex.CADOConnection
+        Dim oConn As VelnoMex.CADOConnection = Nothing
         Dim sMatName As String
         Dim sGridName As String
         Dim sCertaintyTable As String
@@ -344,6 +344,7 @@ Friend Class frmBlockConsensusAnalysis
                 RemoveInputList(nInputList)
                 oConn.Close()
                 oConn.Dispose()
+                oConn = Nothing
                 Exit Sub
             End If
 
@@ -443,6 +444,7 @@ Friend Class frmBlockConsensusAnalysis
 
                 oConn.Close()
                 oConn.Dispose()
+                oConn = Nothing
 
                 ' Reordering runs only when the matrix was kept. It is given the database path and
                 ' runs after this connection is closed.
@@ -460,9 +462,15 @@ Friend Class frmBlockConsensusAnalysis
             Else
                 oConn.Close()
                 oConn.Dispose()
+                oConn = Nothing
             End If
         Catch exp As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sVBError)
             ZenveLor.modOTError.LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sVBError, True)
+        Finally
+            If Not oConn Is Nothing Then
+                oConn.Close()
+                oConn.Dispose()
+            End If
         End Try
 
     End Sub
