@@ -196,9 +196,9 @@ Partial Friend Class frmBlockConsensusProbe
 				fValue = moProbe.AIResults(nCount).Value
 				nInput = 0 'just initialize to avoid VB warning.
 				If Not Single.IsNaN(fValue) Then
-					' NaN and the infinities leave nInput at 0. CInt rounds half to even, so 1.5
-					' gives 2 and 0.5 gives 0.
-					If fValue > Single.MinValue And fValue < Single.MaxValue Then
+					' NaN, the infinities and values outside the Integer range leave nInput at 0.
+					' CInt rounds half to even, so 1.5 gives 2 and 0.5 gives 0.
+					If fValue > Integer.MinValue And fValue < Integer.MaxValue Then
 						nInput = CInt(fValue)
 					End If
 				End If
