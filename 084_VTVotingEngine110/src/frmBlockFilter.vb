@@ -362,6 +362,7 @@ Partial Friend Class frmBlockFilter
             msLongOldScript = Me.txtLongCondition.Text
             InitializeFormulaBuilder(oFrm, True)
             oFrm.ShowDialog()
+            oFrm.Dispose()
             oFrm = Nothing
             Exit Sub
         Catch ex As System.Exception When ZenveLor.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetailedC)
@@ -380,6 +381,7 @@ Partial Friend Class frmBlockFilter
             msShortOldScript = Me.txtShortCondition.Text
             InitializeFormulaBuilder(oFrm, False)
             oFrm.ShowDialog()
+            oFrm.Dispose()
             oFrm = Nothing
             Exit Sub
         Catch ex As System.Exception When ZenveLor.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetailedC)
@@ -432,6 +434,7 @@ Partial Friend Class frmBlockFilter
         Try
 
             VelnoMex.CGrid.SetFields(tdbFilters, "Name", mdtFilters, "Enabled", chkEnable.Checked)
+            Me.mbReCompile = True
 
             Exit Sub
         Catch ex As System.Exception When ZenveLor.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetailedC)
@@ -1250,6 +1253,7 @@ Partial Friend Class frmBlockFilter
             ' expression.
             If sNewScript Is Nothing OrElse sNewScript.Trim.Length = 0 Then
                 ' delete condition
+                mbReCompile = True
                 DeleteCondition(bLong)
             Else
                 ' add a rule to the new condition or change existing one
