@@ -205,6 +205,7 @@ Partial Friend Class frmBlockGA
          ' Values are read back whatever the editor's result was. The accuracy control is then
          ' re-initialised with the returned canned settings before it redisplays.
          fmKB.GetValues(mcolGenes, mnCannedSetting, matCannedSettings)
+         fmKB.Dispose()
 
          ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName + "Gene", True, VelnoMex.modAITypes.enuAIType.enuGeneticAlgorithm, False, False, True, False, Nothing)
          ctlGAAccuracy.Initialize(mnCannedSetting, matCannedSettings, True, moGA, mcolGenes)
@@ -377,7 +378,7 @@ Partial Friend Class frmBlockGA
                Next
             End If
 
-            If lstDate.SelectedItem Is Nothing Then
+            If Not lstDate.Items.Contains(mdDate.ToString) Then
                If lstDate.Items.Count > 0 Then
                   ' The item is a date string and is converted back to Date here.
                   mdDate = lstDate.Items(lstDate.Items.Count - 1)
