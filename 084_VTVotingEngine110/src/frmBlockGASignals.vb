@@ -709,8 +709,8 @@ Friend Class frmBlockGASignals
 
         oGA.Manual = optManual.Checked
         If IsNumeric(txtIterations.Text) Then oGA.Iterations = CInt(txtIterations.Text)
-        ' These conversions rely on ValidateInput having accepted the text. A number outside the
-        ' Short range, for example 40000 in a six-digit box, throws on the CShort lines below.
+        ' These conversions rely on ValidateInput having accepted the text, which also keeps the
+        ' values converted with CShort below within the Short range.
         oGA.Reinitialize = CInt(txtReInitialize.Text)
 
         oGA.PopulationSize = CShort(txtPopSize.Text)
@@ -844,6 +844,9 @@ Friend Class frmBlockGASignals
             If nValue < 1 Then
                 MsgBox(ZenveLor.modLocalize.TL("The 'Population Size' value needs to be a positive value."), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
+            ElseIf nValue > Short.MaxValue Then
+                MsgBox(String.Format(ZenveLor.modLocalize.TL("The 'Population Size' value cannot be greater than {0}."), Short.MaxValue), MsgBoxStyle.Exclamation, BLOCK)
+                Exit Function
             ElseIf CInt(txtNumRules.Text) >= CInt(txtPopSize.Text) Then
                 MsgBox(ZenveLor.modLocalize.TL("The 'Number of Rules' needs to be smaller than the 'Population Size'."), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
@@ -858,6 +861,9 @@ Friend Class frmBlockGASignals
             ' Three intervals is the smallest value accepted.
             If nValue < 3 Then
                 MsgBox(ZenveLor.modLocalize.TL("The 'Discretization intervals' value needs to be greater than 2."), MsgBoxStyle.Exclamation, BLOCK)
+                Exit Function
+            ElseIf nValue > Short.MaxValue Then
+                MsgBox(String.Format(ZenveLor.modLocalize.TL("The 'Discretization intervals' value cannot be greater than {0}."), Short.MaxValue), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
             End If
         End If
