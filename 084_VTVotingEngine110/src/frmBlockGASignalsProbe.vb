@@ -503,6 +503,11 @@ Friend Class frmBlockGASignalsProbe
 
     End Sub
 
+    Private Function GeneIndex() As Integer
+        ' Rows were added to mdtGenes in AIResults order, so the table position is the AIResults index.
+        Return mdtGenes.Rows.IndexOf(mdvGenes(CInt(Me.tdbChromosome.Bookmark)).Row)
+    End Function
+
     Private Sub mnuGeneRanges_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGeneRanges.Click
         Const ksMETHOD As String = "mnuGeneRanges_Click"
         Dim sCrashInfo As String = String.Empty
@@ -511,9 +516,9 @@ Friend Class frmBlockGASignalsProbe
 
         Try
 
-            ' The grid Bookmark is used directly as the AIResults index, so grid row order must
-            ' match the order SetupChromosome added the rows.
-            oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(Me.tdbChromosome.Bookmark).SystemBased, moProbe.AIResults(Me.tdbChromosome.Bookmark).BoolOperator, moProbe.AIResults(Me.tdbChromosome.Bookmark).Bins)
+            ' The grid Bookmark is mapped back to the order SetupChromosome added the rows, which
+            ' is the AIResults order.
+            oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(GeneIndex()).SystemBased, moProbe.AIResults(GeneIndex()).BoolOperator, moProbe.AIResults(GeneIndex()).Bins)
 
             oForm.ShowDialog()
 
@@ -547,7 +552,7 @@ Friend Class frmBlockGASignalsProbe
                 tdbChromosome.SelectedRows.Add(tdbChromosome.RowContaining(oPoint.Y))
                 tdbChromosome.Bookmark = tdbChromosome.RowContaining(oPoint.Y)
 
-                oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(Me.tdbChromosome.Bookmark).SystemBased, moProbe.AIResults(Me.tdbChromosome.Bookmark).BoolOperator, moProbe.AIResults(Me.tdbChromosome.Bookmark).Bins)
+                oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(GeneIndex()).SystemBased, moProbe.AIResults(GeneIndex()).BoolOperator, moProbe.AIResults(GeneIndex()).Bins)
 
                 oForm.ShowDialog()
 
