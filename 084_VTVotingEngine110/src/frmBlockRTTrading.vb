@@ -469,7 +469,7 @@ Friend Class frmBlockRTTrading
             If mdelAddParam Is Nothing Then Exit Sub
 
             'Lock the value
-            cmbTimeframe.SelectedIndex = mnTimeFrame - 1
+            cmbTimeframe.SelectedIndex = Math.Min(Math.Max(mnTimeFrame - 1, 0), 2)
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, True)
         End Try
