@@ -890,7 +890,8 @@ Friend Class frmBlockScore
     End Sub
 
     ''' <summary>
-    ''' Shows a message and returns False at the first bad value. Blank fields are not checked.
+    ''' Shows a message and returns False at the first bad value. Blank fields are refused,
+    ''' because GetValues converts them to numbers.
     ''' </summary>
     Private Function ValidateInput() As Boolean
 
@@ -898,8 +899,11 @@ Friend Class frmBlockScore
 
         ValidateInput = False
 
-        ' A blank long cutoff skips every cutoff check here, including the short cutoff and the
-        ' tick multiplier.
+        If Len(Trim(txtLongCutoff.Text)) = 0 Then
+            MsgBox(TL("The long filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+            Exit Function
+        End If
+
         If Len(Trim(txtLongCutoff.Text)) > 0 Then
 
             If Not IsNumeric(Trim(txtLongCutoff.Text)) Then
@@ -938,6 +942,11 @@ Friend Class frmBlockScore
                 End If
             End If
 
+        End If
+
+        If Len(Trim(txtIgnore.Text)) = 0 Then
+            MsgBox(TL("The sample validation value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+            Exit Function
         End If
 
         If Len(Trim(txtIgnore.Text)) > 0 Then
