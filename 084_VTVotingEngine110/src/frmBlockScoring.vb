@@ -283,14 +283,18 @@ Friend Class frmBlockScoring
                                "Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;" & _
                                "Persist Security Info=False;Data Source=" & msPath)
             oConn.Open()
-            ' Each long table is copied to the same name ending in "-S". For example, with ID
-            ' "B1", "B1_Grid-L" becomes "B1_Grid-S".
-            CopyTable(oConn, msUniqueID & "_Winputhidden-L", msUniqueID & "_Winputhidden-S")
-            CopyTable(oConn, msUniqueID & "_Whiddenhidden-L", msUniqueID & "_Whiddenhidden-S")
-            CopyTable(oConn, msUniqueID & "_Whiddenoutput-L", msUniqueID & "_Whiddenoutput-S")
-            CopyTable(oConn, msUniqueID & "_Grid-L", msUniqueID & "_Grid-S")
-            CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
-            oConn.Close()
+            Try
+                ' Each long table is copied to the same name ending in "-S". For example, with ID
+                ' "B1", "B1_Grid-L" becomes "B1_Grid-S".
+                CopyTable(oConn, msUniqueID & "_Winputhidden-L", msUniqueID & "_Winputhidden-S")
+                CopyTable(oConn, msUniqueID & "_Whiddenhidden-L", msUniqueID & "_Whiddenhidden-S")
+                CopyTable(oConn, msUniqueID & "_Whiddenoutput-L", msUniqueID & "_Whiddenoutput-S")
+                CopyTable(oConn, msUniqueID & "_Grid-L", msUniqueID & "_Grid-S")
+                CopyTable(oConn, msUniqueID & "_Certainty-L", msUniqueID & "_Certainty-S")
+            Finally
+                oConn.Close()
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 
