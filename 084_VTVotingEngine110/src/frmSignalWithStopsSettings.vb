@@ -28,7 +28,7 @@ Public Class frmSignalWithStopsSettings
 #Region "New code"
 
     'Stops control
-    Private ctlStops As ctlBlockStopsExits
+    Private ctlStops As New ctlBlockStopsExits
 
 #End Region
 
