@@ -275,7 +275,7 @@ Friend Class frmStrategyMain
 
         Try
 
-            Dim oReportSetup As New frmReportSetup
+            Using oReportSetup As New frmReportSetup
             Dim colTimeFrames As SortedList = CtlStrategyFlowChart.TimeframesCollection
             ' A one-element array holds the single strategy to analyze, the current one.
             Dim asStrategiesToAnalyze(0) As String
@@ -283,6 +283,7 @@ Friend Class frmStrategyMain
 
             oReportSetup.Initialize(msProfilePath, CtlStrategyFlowChart.ProfileName, asStrategiesToAnalyze, colTimeFrames, Nothing)
             oReportSetup.ShowDialog()
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
@@ -293,7 +294,7 @@ Friend Class frmStrategyMain
         Dim sStack As String = String.Empty
 
         Try
-            Dim oUploadStrategySettings As New frmUploadStrategySettings
+            Using oUploadStrategySettings As New frmUploadStrategySettings
             Dim bOptimized As Boolean
             Dim bUsesOptions As Boolean
             Dim bNoTradePlanBlock As Boolean
@@ -420,6 +421,7 @@ Friend Class frmStrategyMain
                 goMouse.Done()
                 MessageBox.Show(TL("Error: %1", ex.Message), TL("Strategy Upload Error"))
             End Try
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
