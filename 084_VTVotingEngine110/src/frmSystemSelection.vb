@@ -97,9 +97,9 @@ Partial Friend Class frmSystemSelection
 
     Public Sub GetValues(ByRef sSystem As String, _
                          ByRef sDescription As String)
-        ' The name is returned as typed, untrimmed, although validation checked the trimmed text.
+        ' The name is returned trimmed, as validation checked it.
         sSystem = Me.cmbSystems.Text
-        sDescription = Me.txtDescription.Text
+        sDescription = Trim(Me.txtDescription.Text)
     End Sub
 
     Private Function ValidateInput() As Boolean
