@@ -235,14 +235,19 @@ Friend Class frmTradeScope
                 End If
 
 
-                'delete the file if it exists
-                If FileExists(sDestDB) Then System.IO.File.Delete(sDestDB)
-
                 'Check if TradeScope name is not None.
                 If String.Compare(sNewName, "None", True) = 0 Then
                     MsgBox(TL("'%1' is a reserved TradeScope name!", sNewName), MsgBoxStyle.Exclamation, TL("Invalid TradeScope name"))
                     Exit Sub
                 End If
+
+                If String.Compare(Path.GetFullPath(sDestDB), Path.GetFullPath(sSourceDB), True) = 0 Then
+                    MsgBox(TL("'%1' is the current file of this TradeScope!", sDestDB), MsgBoxStyle.Exclamation, TL("Invalid filename"))
+                    Exit Sub
+                End If
+
+                'delete the file if it exists
+                If FileExists(sDestDB) Then System.IO.File.Delete(sDestDB)
 
 
                 If System.IO.File.Exists(sDestDB) Then
@@ -269,7 +274,7 @@ Friend Class frmTradeScope
                                 If sSource.StartsWith(sTradeScopeName & "_") Then
                                     ' Drops the old scope-name prefix, so with the name "Gap",
                                     ' table "Gap_Bins" becomes "Bins".
-                                    db.TableDefs.Item(i).Name = sSource.Substring(sSource.IndexOf("_") + 1)
+                                    db.TableDefs.Item(i).Name = sSource.Substring(sTradeScopeName.Length + 1)
                                 ElseIf String.Compare(sSource, sTradeScopeName, True) = 0 Then
                                     db.TableDefs.Item(i).Name = "Ini"
                                 Else
@@ -343,13 +348,16 @@ Friend Class frmTradeScope
             moTradeScope.StopRun = False
             Refresh()
 
-            bSuccess = moTradeScope.BuildScope(Me)
+            Try
+                bSuccess = moTradeScope.BuildScope(Me)
+            Finally
+                cmdRun.Visible = True
+                cmdRun.Enabled = True
+            End Try
 
 
             ' Cleared again so the next run does not start stopped.
             moTradeScope.StopRun = False
-            cmdRun.Visible = True
-            cmdRun.Enabled = True
             ' A completed build counts as training, so OK saves without the rebuild prompt.
             mbTrainedThisSession = True
             ' Cleared so that closing without OK does not delete the freshly built data.
