@@ -157,6 +157,11 @@ Friend Class frmTradeScopeNew
 			Exit Sub
 		End If
 		
+		If cmbTradeScopeBase.SelectedItem Is Nothing Then
+			MsgBox(TL("Choose a TradeScope to base the new one on."), MsgBoxStyle.Exclamation, TL("New TradeScope"))
+			Exit Sub
+		End If
+		
 		' Copies the chosen template to the new name. The FileExists check above must stay before
 		' this, because File.Copy without overwrite throws when the destination already exists.
 		File.Copy(AppPath() & "\TradeScope\" & cmbTradeScopeBase.SelectedItem.ToString() & ".otd", Destination)
