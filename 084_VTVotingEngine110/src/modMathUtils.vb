@@ -323,7 +323,7 @@ Public Module modMathUtils
 
         Try
             ' Multiply the number by 10 until it is an integer
-            While ((nNumDecimals < CONST_MAX_DECIMALS And Math.Abs(fNumber - CSng(Math.Floor(fNumber))) > CONST_EPSILON))
+            While ((nNumDecimals < CONST_MAX_DECIMALS And Math.Abs(fNumber - Math.Floor(fNumber)) > CONST_EPSILON))
                 fNumber *= 10
                 nNumDecimals += 1
             End While
