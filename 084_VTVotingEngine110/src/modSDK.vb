@@ -246,6 +246,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumIndicators)
                         End If
                     Else
+                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                         IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                     End If
                 End If
@@ -308,11 +309,14 @@ Public Module modSDK
                 ' This should never happen!
                 If Len(Trim$(oIndicator.Name)) <> Len(oIndicator.Name) Then
                     ZenveLor.modOTError.Log(ZenveLor.modLocalize.TL("Indicator name cannot contain white space. Indicator '%1', defined in %2, is not valid!", oIndicator.Name, asNames(i)))
+                    oIndicator.Dispose()
                 ElseIf StrComp(oIndicator.Name, "Indicator", CompareMethod.Text) = 0 Or _
                         StrComp(oIndicator.Name, "Float", CompareMethod.Text) = 0 Then
                     ZenveLor.modOTError.Log(ZenveLor.modLocalize.TL("Indicator '%1', defined in %2, is not valid! 'Indicator', and 'Float' are reserved indicator names.", oIndicator.Name, asNames(i)))
+                    oIndicator.Dispose()
                 ElseIf gcolAllIndicators.Contains(oIndicator.Name) Then
                     ZenveLor.modOTError.Log(ZenveLor.modLocalize.TL("Indicator name is not unique! Indicator '%1' is defined in: %2 and in %3", oIndicator.Name, gcolAllIndicators(oIndicator.Name), asNames(i)))
+                    oIndicator.Dispose()
                 Else
                     gcolAllIndicators.Add(oIndicator.Name, asNames(i))
                     gcolAllIndicatorsPath.Add(asNames(i), sPath)
@@ -427,6 +431,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumStops)
                         End If
                     Else
+                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                         IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                     End If
                 End If
@@ -578,6 +583,7 @@ Public Module modSDK
                                 colPaths.Add(sPath, iNumSystems)
                             End If
                         Else
+                            If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                             IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                         End If
 
@@ -932,6 +938,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumMeasurements)
                         End If
                     Else
+                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                         IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                     End If
                 End If
@@ -965,6 +972,7 @@ Public Module modSDK
                     gcolAllMeasurementsPath.Add(asNames(i), sPath)
                     iNumMeasurements += 1
                 End If
+                oMeasurement.Dispose()
             Next
         Else
             Return -1
@@ -1004,7 +1012,7 @@ Public Module modSDK
             InitializePrivoTraMethodsByPath(sAppPath & "\SDK\", "*.nsl*", colPaths, True)
             For i = 0 To gcolAllPrivoTraMethods.Count - 1
 
-                oPrivoTra = CVotingEngineLib.CreatePrivoTraMethodObject(gcolAllPrivoTraMethods.Values(i).ToString)
+                oPrivoTra = CVotingEngineLib.CreatePrivoTraMethodObject(gcolAllPrivoTraMethods.GetByIndex(i).ToString)
 
                 If oPrivoTra IsNot Nothing Then
                     ReDim Preserve asMethodsNames(iNumMethods)
@@ -1054,6 +1062,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumPrivoTra)
                         End If
                     Else
+                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                         IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                     End If
                 End If
@@ -1158,6 +1167,7 @@ Public Module modSDK
                         colPaths.Add(sPath, iNumStrategyBlocks)
                     End If
                 Else
+                    If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
                     IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
                 End If
             End If
