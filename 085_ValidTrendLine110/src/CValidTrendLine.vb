@@ -47,7 +47,7 @@ Friend Class CValidTrendLine
          mlMinBars = nMinBars
       End If
 
-      mlMaxBars = nMaxBars
+      mlMaxBars = CInt(IIf(nMaxBars > mlBARSMAX, mlBARSMAX, nMaxBars))
       moTrendFor.RSquared = fCorrel
       moTrendRev.RSquared = fCorrel
    End Sub
