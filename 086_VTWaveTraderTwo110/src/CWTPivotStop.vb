@@ -363,7 +363,7 @@ Public Class CWTPivotStop
 
         ' If the prior close is already below the last long pivot, PP is used as the stop instead.
         fStop = IIf(afClose(nEntry - 1) < fRelevantPivot(nEntry - 1), PP, fRelevantPivot(nEntry - 1))
-        If afClose(nEntry - 1) >= fStop Then GetLongPivot = True
+        If fRelevantPivot(nEntry - 1) <> 0 AndAlso afClose(nEntry - 1) >= fStop Then GetLongPivot = True
     End Function
     ''' <summary>
     ''' Mirror of GetLongPivot for shorts: it reads pShort(0) on the same flag and requires the
