@@ -330,7 +330,7 @@ Partial Public Class mdiMain
 
         If Not dicToolstripsBottomRight.Count = 0 Then
             For Each toolBar As ToolStrip In dicToolstripsBottomRight.Values
-                Dim y As Integer = oIni.LoadData(toolBar.Name, "TopRigthTB", GetNextTopPos(listToolstripsBottomRight))
+                Dim y As Integer = oIni.LoadData(toolBar.Name, "TopLeftTB", GetNextTopPos(listToolstripsBottomRight))
                 Dim x As Integer = oIni.LoadData(toolBar.Name, "LeftLeftTB", 0)
                 toolBar.Top = y
                 toolBar.Left = x
@@ -371,19 +371,19 @@ Partial Public Class mdiMain
             If toolbar.Parent Is Me.ToolStripContainer.TopToolStripPanel Then
                 sSide = "Top"
                 goGlobals.goIni.SaveData(toolbar.Name, "LeftTopTB", toolbar.Left)
-                goGlobals.goIni.LoadData(toolbar.Name, "TopTopTB", toolbar.Top)
+                goGlobals.goIni.SaveData(toolbar.Name, "TopTopTB", toolbar.Top)
             ElseIf toolbar.Parent Is Me.ToolStripContainer.RightToolStripPanel Then
                 sSide = "Right"
                 goGlobals.goIni.SaveData(toolbar.Name, "LeftRightTB", toolbar.Left)
-                goGlobals.goIni.LoadData(toolbar.Name, "TopRightTB", toolbar.Top)
+                goGlobals.goIni.SaveData(toolbar.Name, "TopRigthTB", toolbar.Top)
             ElseIf toolbar.Parent Is Me.ToolStripContainer.LeftToolStripPanel Then
                 sSide = "Left"
                 goGlobals.goIni.SaveData(toolbar.Name, "LeftLeftTB", toolbar.Left)
-                goGlobals.goIni.LoadData(toolbar.Name, "TopLeftTB", toolbar.Top)
+                goGlobals.goIni.SaveData(toolbar.Name, "TopLeftTB", toolbar.Top)
             ElseIf toolbar.Parent Is Me.ToolStripContainer.BottomToolStripPanel Then
                 sSide = "Bottom"
                 goGlobals.goIni.SaveData(toolbar.Name, "LeftBottomTB", toolbar.Left)
-                goGlobals.goIni.LoadData(toolbar.Name, "TopBottomTB", toolbar.Top)
+                goGlobals.goIni.SaveData(toolbar.Name, "TopBottomTB", toolbar.Top)
             Else
                 ' A visible bar outside all four panels is recorded as docked on top.
                 sSide = "Top"
