@@ -599,6 +599,8 @@ Partial Public Class mdiMain
         ' nothing.
         If asProfiles Is Nothing OrElse asProfiles.Length = 0 Then
             mnuPopupLeadingIndicatorAddClocks.Enabled = False
+        Else
+            mnuPopupLeadingIndicatorAddClocks.Enabled = True
         End If
 
         For nIndex = 0 To asProfiles.Length - 1
