@@ -34,6 +34,7 @@ Partial Public Class mdiMain
                 MsgBox(TL("Another instance of %1 is still running! Please wait for it to exit, and then try again.", Application.ProductName), MsgBoxStyle.Critical, TL("Another copy of %1 is still running.", Application.ProductName))
                 Me.Hide()
                 Application.Exit()
+                Exit Sub
             End If
 
             If goGlobals Is Nothing OrElse goGlobals.goIni Is Nothing Then
