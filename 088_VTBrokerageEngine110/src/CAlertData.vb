@@ -75,12 +75,15 @@ Friend Class CAlertData
             Exit Function
         End If
 
-        Do While OleDbDataReader.Read
-            oAlert = ReadAlertData(OleDbDataReader)
-            colAlerts.Add(oAlert)
-        Loop
-        OleDbDataReader.Close()
-        OleDbCommand.Dispose()
+        Try
+            Do While OleDbDataReader.Read
+                oAlert = ReadAlertData(OleDbDataReader)
+                colAlerts.Add(oAlert)
+            Loop
+        Finally
+            OleDbDataReader.Close()
+            OleDbCommand.Dispose()
+        End Try
         Return True
 
     End Function
@@ -303,7 +306,7 @@ Friend Class CAlertData
         oAlert.DateHit = CDate(modDBUtils.ScreenForNull(drAlert("DateHit"), #1/1/1970#))
         oAlert.RTValueHit = CSng(modDBUtils.ScreenForNull(drAlert("RTValueHit"), 0.0F))
         oAlert.Periodicity = CType(modDBUtils.ScreenForNull(drAlert("Periodicity"), ZenveLor.enuPeriodicity.enuPeriodInvalid), ZenveLor.enuPeriodicity)
-        oAlert.Compression = CShort(drAlert("Compression"))
+        oAlert.Compression = CShort(modDBUtils.ScreenForNull(drAlert("Compression"), 0S))
         oAlert.Trendline = CBool(modDBUtils.ScreenForNull(drAlert("Trendline"), False))
         oAlert.TrendlineDate1 = CDate(modDBUtils.ScreenForNull(drAlert("TrendlineDate1"), #1/1/1970#))
         oAlert.TrendlineDate2 = CDate(modDBUtils.ScreenForNull(drAlert("TrendlineDate2"), #1/1/1970#))
