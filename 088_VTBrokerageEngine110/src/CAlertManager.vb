@@ -339,6 +339,7 @@ Public Class CAlertManager
 
         dbPortfolio = goDBEngine().OpenDatabase(sPortfolioDBPath)
 
+        Try
         sSQL = "Select * From [Alerts]"
         rsPortfolio = dbPortfolio.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenForwardOnly)
 
@@ -361,7 +362,7 @@ Public Class CAlertManager
                     oAlert.SymbolType = oSymbol.SymbolType
                 End If
 
-                oAlert.DirectionBelow = CBool(ScreenForNull(rsPortfolio.Fields("Direction_Below").Value, ""))
+                oAlert.DirectionBelow = CBool(ScreenForNull(rsPortfolio.Fields("Direction_Below").Value, False))
                 oAlert.RTField = CType(ScreenForNull(rsPortfolio.Fields("RTField").Value, 0), IAlertManager.enuAlertType)
                 oAlert.Status = CType(ScreenForNull(rsPortfolio.Fields("Status").Value, 0), IAlertManager.enuAlertStatus)
                 oAlert.GTC = CBool(ScreenForNull(rsPortfolio.Fields("GTC").Value, False))
@@ -399,8 +400,10 @@ Public Class CAlertManager
             rsPortfolio.MoveNext()
         Loop
 
-        rsPortfolio.Close()
-        dbPortfolio.Close()
+        Finally
+            If Not rsPortfolio Is Nothing Then rsPortfolio.Close()
+            dbPortfolio.Close()
+        End Try
         rsPortfolio = Nothing
         dbPortfolio = Nothing
     End Sub
@@ -420,8 +423,11 @@ Public Class CAlertManager
                     "      [Country] = '" & SQLFixup(sCountry) & "' AND " & _
                     "      [Exchange] = '" & SQLFixup(sExchange) & "' AND " & _
                     "      [SymbolType] = " & nSymbolType
-        oConn.ExecuteNonQuery(sSQL)
-        oConn.Close()
+        Try
+            oConn.ExecuteNonQuery(sSQL)
+        Finally
+            oConn.Close()
+        End Try
 
         'Import the relevant GO's from the 'alert' OTD file
         oConn.Open("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sDBPath)
@@ -434,8 +440,11 @@ Public Class CAlertManager
                 "      [Country] = '" & SQLFixup(sCountry) & "' AND " & _
                 "      [Exchange] = '" & SQLFixup(sExchange) & "' AND " & _
                 "      [SymbolType] = " & nSymbolType
-        oConn.ExecuteNonQuery(sSQL)
-        oConn.Close()
+        Try
+            oConn.ExecuteNonQuery(sSQL)
+        Finally
+            oConn.Close()
+        End Try
 
         oConn = Nothing
     End Sub
