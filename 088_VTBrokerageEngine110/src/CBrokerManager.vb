@@ -1110,7 +1110,7 @@ Partial Public Class CBrokerManager
 			If bFromUI Then
 				If goGlobals.goIni.LoadData("TradeView", "ShowWarning", True) Then
 					frm = New frmTradeViewWarning
-					frm.Show()
+					frm.ShowDialog()
 					If frm.chkDoNotShow.Checked Then
 						goGlobals.goIni.SaveData("TradeView", "ShowWarning", False)
 					End If
@@ -1756,7 +1756,7 @@ Partial Public Class CBrokerManager
 	''' </summary>
 	Private Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
 		mbTradingIntoElite = True
-		UpdateEliteConnection(True)
+		Return UpdateEliteConnection(True)
 	End Function
 
 #Region "Properties"
@@ -2962,6 +2962,10 @@ Partial Public Class CBrokerManager
 			goMouse.Done()
 		Catch ex As Exception
 			goMouse.Done()
+			oTradeViewForm.Dispose()
+			goTradeViewUILock.ReleaseMutex()
+			goTradeViewUILock.Close()
+			goTradeViewUILock = Nothing
 			MessageBox.Show(ex.Message, TL("TradeView Server Error"), MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Return
 		End Try
@@ -3162,14 +3166,14 @@ Partial Public Class CBrokerManager
 		Dim bResult As Boolean
 		Dim sResultCode As String
 
+		If oClient Is Nothing Then Return False
+
+		'Don't connect twice at the same time
+		If mbConnectingToBroker Then Exit Function
+
+		mbConnectingToBroker = True
+
 		Try
-			If oClient Is Nothing Then Return False
-
-			'Don't connect twice at the same time
-			If mbConnectingToBroker Then Exit Function
-
-			mbConnectingToBroker = True
-
 			Log("Brokerage connection attempt to: {0}", oClient.Broker)
 
 			If Not oClient.Connect(sUserID, sPassword, sAccountName, sHost, _
