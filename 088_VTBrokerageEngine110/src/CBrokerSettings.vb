@@ -109,6 +109,7 @@ Public Class CBrokerSettings
         End If
 
         oIni.Dispose()
+        ofrmSettings.Dispose()
 
         Return (True)
     End Function
