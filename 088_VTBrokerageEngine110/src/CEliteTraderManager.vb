@@ -265,6 +265,7 @@ Friend Class CEliteTraderManager
                 Catch ex As Exception
                     sError = ex.Message
                     LogError(ex, Err.Number, Err.Description, True)
+                    Return False
                 End Try
             Else
                 Log("Not OmniVest, nor EliteServer is set in Dalriza.INI file. Some OmniVest/Elite funtions may not work properly.")
@@ -295,7 +296,12 @@ Friend Class CEliteTraderManager
 
     Public Function PublishSystemStarted(ByVal nSystemId As Integer, ByRef sErrors As String) As Boolean
         Try
-            msOmniVestErrors = String.Empty
+            moOmniVestErrorsLock.EnterWriteLock()
+            Try
+                msOmniVestErrors = String.Empty
+            Finally
+                moOmniVestErrorsLock.ExitWriteLock()
+            End Try
 
             If ValidateConnection(sErrors) = False Then Return False
             goStrategyRunnerAPI.PublishSystemStarted(nSystemId)
@@ -483,6 +489,7 @@ Friend Class CEliteTraderManager
             End With
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, True)
+            Return False
         End Try
         Return True
     End Function
@@ -558,6 +565,12 @@ Friend Class CEliteTraderManager
                         msg = queueCopy.Peek()
                         If ExecuteEliteMethod(msg, msg.bHistorical, Not msg.bHistorical) Then
                             queueCopy.Dequeue()
+                        ElseIf goStrategyRunnerAPI IsNot Nothing AndAlso goStrategyRunnerAPI.Connected = False Then
+                            Try
+                                goStrategyRunnerAPI.Connect()
+                            Catch ex As Exception
+                                CLogUtils.LogIt("EliteTrader: Reconnect failed: " & ex.Message, CLogUtils.enuLogFrequency.enuNormal)
+                            End Try
                         End If
                         Thread.Sleep(10)
                     Loop
