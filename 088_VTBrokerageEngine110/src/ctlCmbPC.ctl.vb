@@ -539,6 +539,7 @@ Public Class ctlCmbPC
         Dim sSource As String = String.Empty
 
         Try
+            MyBase.OnDropDownStyleChanged(e)
 
             Select Case DropDownStyle
                 Case ComboBoxStyle.DropDown
@@ -568,7 +569,11 @@ Public Class ctlCmbPC
 
             If mbEditable = False AndAlso (nKeyCode = System.Windows.Forms.Keys.Delete Or nKeyCode = System.Windows.Forms.Keys.Back) Then
                 nKeyCode = 0
+                e.Handled = True
+                e.SuppressKeyPress = True
             End If
+
+            MyBase.OnKeyDown(e)
         Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, True)
         End Try
@@ -593,6 +598,8 @@ Public Class ctlCmbPC
         Dim sSource As String = String.Empty
 
         Try
+            MyBase.OnKeyPress(e)
+
             ' When not editable, every key character is swallowed so the text cannot be typed
             ' over.
             If mbEditable = False Then
