@@ -155,15 +155,15 @@ Partial Friend Class frmBrokerAdd
             chkPreviewOrders.Visible = bDalveDex
             fraForexTranslation.Visible = Not bDalveDex
             txtUserID.Enabled = Not bSeperateHost
-            lblUserID.Enabled = txtUserID.Visible
+            lblUserID.Enabled = txtUserID.Enabled
             txtPassword.Enabled = Not bSeperateHost
-            lblPassword.Enabled = txtPassword.Visible
+            lblPassword.Enabled = txtPassword.Enabled
             txtHost.Enabled = bSeperateHost
-            lblHost.Enabled = txtHost.Visible
+            lblHost.Enabled = txtHost.Enabled
             txtPort.Enabled = bSeperateHost
-            lblPort.Enabled = txtPort.Visible
+            lblPort.Enabled = txtPort.Enabled
             txtClientID.Enabled = bSeperateHost
-            lblClientID.Enabled = txtClientID.Visible
+            lblClientID.Enabled = txtClientID.Enabled
 
             ' Initialize moves each DalveDex field onto the spot of its host, port, client ID or
             ' timeout partner. Each pair must therefore be set to opposite visibility, or the two
@@ -443,9 +443,9 @@ Partial Friend Class frmBrokerAdd
         sName = txtName.Text
         sUserID = txtUserID.Text
         sPassword = txtPassword.Text
-        ' The timeout is converted for every broker, including DalveDex, where ValidateInput
-        ' never checks it.
-        nTimeout = CInt(txtTimeout.Text)
+        ' The timeout is converted only when numeric, because ValidateInput never checks it
+        ' for DalveDex.
+        If IsNumeric(txtTimeout.Text) Then nTimeout = CInt(txtTimeout.Text)
 
         If mcolBrokers.Client(sBroker).UsesSeperateHost Then
             sHost = txtHost.Text
