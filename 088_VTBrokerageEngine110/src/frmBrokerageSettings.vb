@@ -140,6 +140,8 @@ Friend Class frmBrokerageSettings
         Catch exc As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
             ZenveLor.modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
 
+        Finally
+            If frmBrokerAdd IsNot Nothing Then frmBrokerAdd.Dispose()
         End Try
     End Sub
 
@@ -168,6 +170,7 @@ Friend Class frmBrokerageSettings
         Dim sPrimaryExchange As String
         Dim sDefaultCurrency As String
         Dim frmBrokerUpdate As frmBrokerUpdate
+        Dim oBrokerageIni As VelnoMex.CIni
 
         Try
 
@@ -196,6 +199,11 @@ Friend Class frmBrokerageSettings
 
 
             Call LoadOAuthTokens(sBroker, sName, sConsumerKey, sConsumerSecret, sOAuthToken, sOAuthTokenSecret)
+            If String.Compare(sBroker, "DalveDex", True) = 0 Then
+                oBrokerageIni = New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, sBroker)
+                bPreviewOrders = CBool(oBrokerageIni.LoadData(sName, "PreviewOrders", "False"))
+                oBrokerageIni.Dispose()
+            End If
 
             Call frmBrokerUpdate.Initialize(sBroker, sName, Me.mcolBrokers.Client(sBroker).UsesSeperateHost, Me.mcolBrokers.Client(sBroker).UsesForexTranslation, sUserID, sPassword, sHost, iPort, nClient, iConnectTimeoutSeconds, sConsumerKey, sConsumerSecret, sOAuthToken, sOAuthTokenSecret, bPreviewOrders, nMaxLeverage, sForexSpotSymbol, sForexContributor, Me.mcolForexSpotCodes, Me.mcolForexContributors, Me.mdtBrokers, sPrimaryExchange, sDefaultCurrency)
 
@@ -224,6 +232,8 @@ Friend Class frmBrokerageSettings
             ZenveLor.modOTError.LogError(exc, Err.Number,
                                 Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
 
+        Finally
+            If frmBrokerUpdate IsNot Nothing Then frmBrokerUpdate.Dispose()
         End Try
 
     End Sub
@@ -260,6 +270,8 @@ Friend Class frmBrokerageSettings
             ZenveLor.modOTError.LogError(exc, Err.Number,
                                 Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
 
+        Finally
+            If frmStrategyUpdate IsNot Nothing Then frmStrategyUpdate.Dispose()
         End Try
     End Sub
 
