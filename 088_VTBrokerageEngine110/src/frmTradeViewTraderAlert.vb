@@ -69,11 +69,13 @@ Public Class frmTradeViewTraderAlert
 
             If frm.ShowDialog <> Windows.Forms.DialogResult.OK Then
 
+                frm.Dispose()
                 Exit Sub
 
             End If
 
             frm.GetValue(sFilename)
+            frm.Dispose()
 
             If sFilename.Length = 0 Then
 
