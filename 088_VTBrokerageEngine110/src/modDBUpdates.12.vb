@@ -41,7 +41,13 @@ Partial Module modDBUpdates
 
             'count the number of conditions we really need to write
             'we don't write out inactive conditions if there are no active conditions
-            oWriter.Write(.Conditions.Count)
+            nCount = 0
+            For Each oCondition In .Conditions
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
+                    nCount += 1
+                End If
+            Next
+            oWriter.Write(nCount)
             For Each oCondition In .Conditions
                 ' Inactive conditions are not serialised, including those made inactive because
                 ' their stop was dropped.
@@ -710,7 +716,13 @@ Partial Module modDBUpdates
 
             'count the number of conditions we really need to write
             'we don't write out inactive conditions if there are no active conditions
-            oWriter.Write(.Conditions.Count)
+            Dim nCount As Integer = 0
+            For Each oCondition As ITradeCondition In .Conditions
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
+                    nCount += 1
+                End If
+            Next
+            oWriter.Write(nCount)
             For Each oCondition As ITradeCondition In .Conditions
                 If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary2010PR3H(oCondition, oWriter)
