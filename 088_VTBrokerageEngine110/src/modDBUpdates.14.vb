@@ -625,9 +625,12 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        ' The count written is the full condition count, taken before any None conditions are
-        ' skipped below.
-        oWriter.Write(oTradeStep.Conditions.Count)
+        ' The count written excludes undefined conditions, which are skipped below.
+        Dim nSaved As Integer = 0
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nSaved += 1
+        Next
+        oWriter.Write(nSaved)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 'Do not save no condition conditions
