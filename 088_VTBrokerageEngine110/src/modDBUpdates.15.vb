@@ -99,7 +99,11 @@ Partial Friend Module modDBUpdates
 		Call oWriter.Write(oTradeStep.Completed)
 		Call oWriter.Write(oTradeStep.StartDate.ToOADate)
 		Call oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-		Call oWriter.Write(oTradeStep.Conditions.Count)
+		Dim nCount As Integer = 0
+		For Each oTradeCondition In oTradeStep.Conditions
+			If (oTradeCondition.ConditionType <> 0&) Then nCount += 1
+		Next
+		Call oWriter.Write(nCount)
 		
 		For	Each oTradeCondition In oTradeStep.Conditions
 			If (oTradeCondition.ConditionType <> 0&) Then Call TradeConditionToBinary2010PR3L(oTradeCondition, oWriter)
