@@ -26,7 +26,11 @@ Partial Friend Module modDBUpdates
         ' keeps the step layout the same, so TradeStepFromBinary2011PR3X can read it.
         oWriter.Write(0.0F)
 
-        oWriter.Write(oTradeStep.Conditions.Count)
+        Dim nCount As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nCount += 1
+        Next oTradeCondition
+        oWriter.Write(nCount)
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2011PR3L(oTradeCondition, oWriter)
@@ -249,6 +253,7 @@ Partial Friend Module modDBUpdates
         moTradePlans = New SortedList
         msSQL = "Select * From [TradePlans]"
         moRwsTradePlans = oDatabase.OpenRecordset(msSQL, DAO.RecordsetTypeEnum.dbOpenDynaset)
+        Try
         Do While Not moRwsTradePlans.EOF
             ' CStr raises InvalidCastException on a Null column value. This stops the whole
             ' upgrade partway through.
@@ -284,7 +289,10 @@ Partial Friend Module modDBUpdates
 
         Loop
 
-        moRwsTradePlans.Close()
+        Finally
+            If Not oReader Is Nothing Then oReader.Close()
+            moRwsTradePlans.Close()
+        End Try
 
     End Sub
 
@@ -441,7 +449,11 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
         oWriter.Write(oTradeStep.UnderlyerClose)
-        oWriter.Write(oTradeStep.Conditions.Count)
+        Dim nCount As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nCount += 1
+        Next oTradeCondition
+        oWriter.Write(nCount)
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2011PR3X(oTradeCondition, oWriter)
