@@ -265,7 +265,7 @@ Partial Module modDBUpdates
 		oFinderSettings.VolumeMin = oReader.ReadSingle
 		oFinderSettings.VolumeMax = oReader.ReadSingle
 		oFinderSettings.BidAskSpreadMin = oReader.ReadSingle
-		oFinderSettings.BidAskSpreadMin = oReader.ReadSingle
+		oFinderSettings.BidAskSpreadMax = oReader.ReadSingle
 		oFinderSettings.IVMin = oReader.ReadSingle
 		oFinderSettings.IVMax = oReader.ReadSingle
 		oFinderSettings.RunAllPlans = oReader.ReadBoolean
@@ -376,7 +376,11 @@ Partial Module modDBUpdates
 		oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 		oWriter.Write(oTradeStep.UnderlyerClose)
 
-		oWriter.Write(oTradeStep.Conditions.Count)
+		Dim nConditionCount As Integer = 0
+		For Each oCountCondition As ITradeCondition In oTradeStep.Conditions
+			If oCountCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nConditionCount += 1
+		Next
+		oWriter.Write(nConditionCount)
 		For Each oCondition As ITradeCondition In oTradeStep.Conditions
 			If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then Continue For
 			TradeConditionToBinary2013PR2G(oCondition, oWriter)
