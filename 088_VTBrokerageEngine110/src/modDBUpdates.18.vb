@@ -89,6 +89,7 @@ Partial Module modDBUpdates
 
             oTradePlan = New CTradePlan
             oReader = ReadBinaryData(oRecordset.Fields("TradePlanData"))
+            If oReader IsNot Nothing Then
             ' Only TradePlanData is selected from templates, so the context is passed as blanks,
             ' -1, None and 0 instead of row values.
             TradePlanFromBinary2016PR3A("", "", "", "", -1, enuPeriodicity.enuPeriodAll, 0, "", oStops, oOTUtility, oReader, oTradePlan)
@@ -104,6 +105,7 @@ Partial Module modDBUpdates
             oWriter.Close()
             oWriter = Nothing
             oMemStream = Nothing
+            End If
             oRecordset.MoveNext()
 
         Loop
@@ -260,13 +262,19 @@ Partial Module modDBUpdates
     Private Sub TradeStepToBinary2016PR3A(ByVal oTradeStep As ITradeStep, ByVal oWriter As BinaryWriter)
 
         Dim oCondition As ITradeCondition
+        Dim nCount As Integer
 
         oWriter.Write(oTradeStep.Started)
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
         oWriter.Write(oTradeStep.UnderlyerClose)
-        oWriter.Write(oTradeStep.Conditions.Count)
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
+                nCount += 1
+            End If
+        Next oCondition
+        oWriter.Write(nCount)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2016PR3A(oCondition, oWriter)
@@ -664,6 +672,7 @@ Partial Module modDBUpdates
 
         Do Until oRecordset.EOF
             oReader = ReadBinaryData(oRecordset.Fields("PositionData"))
+            If oReader IsNot Nothing Then
             oPositionManager = PositionManagerFromBinary2016PR3D(oReader)
             oReader.Close()
             oReader = Nothing
@@ -679,6 +688,7 @@ Partial Module modDBUpdates
             oWriter.Close()
             oMemStream = Nothing
             oWriter = Nothing
+            End If
             oRecordset.MoveNext()
         Loop
         oRecordset.Close()
