@@ -320,7 +320,11 @@ Partial Friend Module modDBUpdates
 
         oWriter.Write(oTradeStep.UnderlyerClose)
 
-        oWriter.Write(oTradeStep.Conditions.Count())
+        Dim nWrittenCount As Integer = 0
+        For Each oTradeCondition In oTradeStep.Conditions
+            If (oTradeCondition.ConditionType <> enuConditionType.enuUndefined) Then nWrittenCount += 1
+        Next
+        oWriter.Write(nWrittenCount)
 
         For Each oTradeCondition In oTradeStep.Conditions
 
