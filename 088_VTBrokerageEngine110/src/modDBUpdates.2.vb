@@ -398,6 +398,7 @@ Partial Module modDBUpdates
 
     Private Sub TradeStepToBinary3G(ByVal oWriter As System.IO.BinaryWriter, ByVal oTradeStep As ITradeStep)
         Dim oTradeCondition As ITradeCondition
+        Dim nConditionCount As Integer
 
         ' These are 5 fixed bytes ahead of each step, matching the two values
         ' TradeStepFromBinary3G skips.
@@ -410,7 +411,10 @@ Partial Module modDBUpdates
             oWriter.Write(.StartDate.ToOADate)
             oWriter.Write(.CompletedDate.ToOADate)
 
-            oWriter.Write(.Conditions.Count) 'Save Conditions Collection
+            For Each oTradeCondition In .Conditions
+                If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nConditionCount = nConditionCount + 1
+            Next oTradeCondition
+            oWriter.Write(nConditionCount) 'Save Conditions Collection
             For Each oTradeCondition In .Conditions
                 If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     TradeConditionToBinary3G(oWriter, oTradeCondition)
