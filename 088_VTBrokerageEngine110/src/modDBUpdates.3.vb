@@ -304,9 +304,8 @@ Partial Module modDBUpdates
             sAccountNumber = CStr(oRS.Fields("AccountNumber").Value)
             oReader = CDBUtils.ReadBinaryData(oRS.Fields("AccountData"))
             oAccount = AccountFromBinary4A(sAccountNumber, oReader, True)
-            ' Entries are keyed by account name here, unlike LoadAccountData4A, which keys by
-            ' number.
-            colAccounts.AddAccount(oAccount.AccountName, oAccount)
+            ' Entries are keyed by account number here, as in LoadAccountData4A.
+            colAccounts.AddAccount(oAccount.AccountNumber, oAccount)
             oReader.Close()
             oRS.MoveNext()
         End While
