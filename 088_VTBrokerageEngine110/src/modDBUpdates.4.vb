@@ -40,6 +40,8 @@ Partial Module modDBUpdates
         Dim nCommissionType As enuCalculationMethod
         Dim colHistPositions As List(Of IPosition)
         Dim colOpenPositions As List(Of IPosition)
+        Dim colAccountNumbers As List(Of String)
+        Dim nIndex As Integer
         Dim oPosition As IPosition
         Dim oAccount As IAccount
 
@@ -52,6 +54,7 @@ Partial Module modDBUpdates
         colAccounts = New SyvaNo.CAccountCollection
         colHistPositions = New List(Of IPosition)
         colOpenPositions = New List(Of IPosition)
+        colAccountNumbers = New List(Of String)
         Call LoadAccountData4A(colAccounts, oDatabase, sBroker, False)
 
         ' With no accounts for this broker, nothing is read or rewritten.
@@ -74,6 +77,7 @@ Partial Module modDBUpdates
                 Else
                     colOpenPositions.Add(PositionFromBinary4A(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, SymbolData))
                 End If
+                colAccountNumbers.Add(CStr(rs.Fields("AccountNumber").Value))
                 SymbolData.Close()
 
                 rs.MoveNext()
@@ -81,19 +85,25 @@ Partial Module modDBUpdates
             rs.Close()
             rs = Nothing
 
-            ' Every position is tried against every account. The update query filters on
-            ' AccountNumber, so only rows stored under that account change and the rest are left
-            ' as they are.
+            ' Each position is written only to the account whose row it came from. The update
+            ' query filters on AccountNumber, so only rows stored under that account change and
+            ' the rest are left as they are.
             If (bHistorical) Then
-                For Each oPosition In colHistPositions
+                For nIndex = 0 To colHistPositions.Count - 1
+                    oPosition = colHistPositions(nIndex)
                     For Each oAccount In colAccounts.Accounts
-                        Call UpdateHistoricalPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                        If (oAccount.AccountNumber = colAccountNumbers(nIndex)) Then
+                            Call UpdateHistoricalPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                        End If
                     Next
                 Next
             Else
-                For Each oPosition In colOpenPositions
+                For nIndex = 0 To colOpenPositions.Count - 1
+                    oPosition = colOpenPositions(nIndex)
                     For Each oAccount In colAccounts.Accounts
-                        Call UpdateOpenPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                        If (oAccount.AccountNumber = colAccountNumbers(nIndex)) Then
+                            Call UpdateOpenPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                        End If
                     Next
                 Next
             End If
