@@ -453,6 +453,7 @@ Partial Friend Module modDBUpdates
             End If
             rs.MoveNext()
         Loop
+        rs.Close()
     End Sub
 
     ''' <summary>
@@ -544,8 +545,12 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ZenveLor.ITradeCondition
+        Dim nNumConditions As Int32 = 0
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nNumConditions += 1
+        Next
+        oWriter.Write(nNumConditions)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 ' Don't save conditions without a type
