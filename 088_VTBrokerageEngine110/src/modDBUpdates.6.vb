@@ -622,6 +622,8 @@ Partial Module modDBUpdates
             End If
             oRecordset.MoveNext()
         Loop
+        oRecordset.Close()
+        oRecordset = Nothing
 
     End Sub
 
