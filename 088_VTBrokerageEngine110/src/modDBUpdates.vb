@@ -646,6 +646,14 @@ Partial Module modDBUpdates
         Next nParameter
         oTradeCondition.Stop.UseClosePrice = oReader.ReadBoolean()
         oTradeCondition.Stop.Unit = CType(oReader.ReadInt16(), enuPriceUnit)
+      Else
+        For nParameter = 0 To nParameters - 1
+          nParameterNameLength = oReader.ReadByte()
+          oReader.ReadChars(nParameterNameLength)
+          oReader.ReadSingle()
+        Next nParameter
+        oReader.ReadBoolean() ' UseClosePrice
+        oReader.ReadInt16() ' Unit
       End If
     End If
 
