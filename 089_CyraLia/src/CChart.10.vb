@@ -101,12 +101,14 @@ Partial Public Class CChart
 			Next oPlot
 
 			' Plots must be set on the template before Save writes it.
-			moTemplate.SetPlots(oTemplateCollection)
-			moTemplate.Save()
-
-			If oTemplateCollection IsNot Nothing Then
-				oTemplateCollection.Dispose()
-			End If
+			Try
+				moTemplate.SetPlots(oTemplateCollection)
+				moTemplate.Save()
+			Finally
+				If oTemplateCollection IsNot Nothing Then
+					oTemplateCollection.Dispose()
+				End If
+			End Try
 
 			If oChildren IsNot Nothing Then
 				oChildren.Clear()
@@ -627,20 +629,20 @@ Partial Public Class CChart
 		' all of them.
 		matPlotInfo(6).fHeightPercent = nOriginalPriceHeight
 
-		' The total uses the full plots' combined share, which now also sits in pane 6, plus
-		' panes 1 and 3.
-		nOriginalPriceHeight = nOriginalPriceHeight + matPlotInfo(1).fHeightPercent + matPlotInfo(3).fHeightPercent
-
            If mbVolumeVisible = False Or mbShowVolumeData = False Then
                matPlotInfo(3).fHeightPercent = 0
            End If
+
+		' The total uses the full plots' combined share, which now also sits in pane 6, plus
+		' panes 1 and 3.
+		nOriginalPriceHeight = nOriginalPriceHeight + matPlotInfo(1).fHeightPercent + matPlotInfo(3).fHeightPercent
 
 		If Not (mbShowDateScale) Then
 			matPlotInfo(8).fHeightPercent = 0
 		End If
 
-		' The divisor is the total taken before volume and date percentages were zeroed, so
-		' those shares still count in it. Example: full plots 0.6 and 0.6, pane 1 at 0.4 and
+		' The divisor is the total taken after a hidden volume share was zeroed; the date
+		' share never counts in it. Example: full plots 0.6 and 0.6, pane 1 at 0.4 and
 		' volume at 0.4 give 2.0, a multiplier of 0.5, and full plots of 0.3 each. A total of
 		' zero divides by zero.
 		fHeightMultiplier = 1 / nOriginalPriceHeight
