@@ -338,7 +338,7 @@ Partial Public Class CChart
         SetChartScale(enuChartArea.enuChartAreaSignals, True, False, lStartTBO - 0.5, 0, lEndTBO - lStartTBO + 1, 1)
         ' Full plots use a fixed range from -1 to 1 on the bar axis.
         SetChartScale(enuChartArea.enuChartAreaFullPlot, True, False, lStartTBO - 0.5, -1, lEndTBO - lStartTBO + 1, 2)
-        SetChartScale(enuChartArea.enuChartAreaFullPlotScale, False, True, 0, -1, 1, 2)
+        SetChartScale(enuChartArea.enuChartAreaFullPlotScale, True, False, 0, -1, 1, 2)
 
         SetChartScale(enuChartArea.enuChartAreaControlsMinimize, True, False, 0, 0, 1, 1)
         SetChartScale(enuChartArea.enuChartAreaControlsRestore, True, False, 0, 0, 1, 1)
