@@ -302,7 +302,7 @@ Partial Public Class CChart
         Else
             If bLiveChart = True Then
                 'set start rec to the top record
-                lStartRec = moDP.FindRecordByDate(goGlobals.OT_Now)
+                lStartRec = objDPWeekly.FindRecordByDate(goGlobals.OT_Now)
                 If lStartRec < 0 Then
                     Exit Sub
                 End If
