@@ -561,7 +561,7 @@ Public Partial Class CChart
                     nCompression = 1
 
                     ' there is space for at least one quarterly item
-                Case fMillisecond < mfSMALLESTHEIGHT
+                Case fMillisecond < 3 * 31
                     nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     nCompression = 1
 
