@@ -88,6 +88,7 @@ Partial Public Class CChart
             fNextTBOY = matScales(lEnum).tDevScale.fOriginY + matScales(lEnum).tDevScale.fHeight
 
             'go thru all the RT variables and create a large string
+            sBidAsk = String.Empty
             For i = 0 To mnNumRTFields - 1
                 ' This first pass only measures the full-length text to choose between compact and
                 ' full fields.
