@@ -106,7 +106,11 @@ Partial Public Class CChart
                     fStartY = fUseDataBoxY1
                 End If
             Case enuDataValuesWinPos.enuBottomLeftWin
-                fStartX = fUseDataBoxX1
+                If fCrosshairsY >= fYLeftTop Then
+                    fStartX = fXRightBottom + 1
+                Else
+                    fStartX = fUseDataBoxX1
+                End If
                 fStartY = fUseDataBoxY1
             Case enuDataValuesWinPos.enuTopRightWin
                 fStartX = fUseDataBoxX1
@@ -527,7 +531,7 @@ AllDone:
         Dim bMultiMode As Boolean
         Dim fTwoBarWidth As Single
         Dim fOffset As Single
-        Dim lMaxMultistart As Int32
+        Dim lMaxMultistart As Int32 = -1
 
         fMin = matScales(1).tUserScale.fOriginY
         fMax = fMin + matScales(1).tUserScale.fHeight
@@ -564,11 +568,11 @@ AllDone:
                     lMaxMultistart = lMultiStart
 
                     ' lMultiEnd becomes the last main record before the next coarse period starts.
-                    ' An exact hit steps back one; a miss uses the insertion point from the
-                    ' bitwise complement, clamped to the main data and to afOpen.
+                    ' An exact hit steps back one; a miss steps back one from the insertion point
+                    ' given by the bitwise complement, clamped to the main data and to afOpen.
                     lMultiEnd = Array.BinarySearch(adDate, 0, lEndRec + 1, oDPMulti.TradePeriodPC.NextTradeDate(adDate(lIndex)))
                     If lMultiEnd < 0 Then
-                        lMultiEnd = lMultiEnd Xor -1
+                        lMultiEnd = (lMultiEnd Xor -1) - 1
                         If lMultiEnd < 0 Then
                             lMultiEnd = 0
                         End If
