@@ -87,7 +87,7 @@ Partial Public Class CChart
 		Dim lBarColor() As Integer
 		Dim lLineColor() As Integer
 		Dim lRecMulti As Integer
-		Dim nColorChangeDay As Integer
+		Dim nColorChangeDay As Integer = -1
 		Dim bDrawMultiCompression As Boolean
 		Dim lRecCurr As Integer
 		Dim lRecNext As Integer
@@ -144,9 +144,10 @@ Partial Public Class CChart
 									If lRecNext < 0 Then
 										' A negative BinarySearch result is the bitwise complement
 										' of the insertion point. Xor -1 turns it back into the
-										' index of the first later record, which is then clamped
-										' to the valid records.
-										lRecNext = lRecNext Xor -1
+										' index of the first later record, the next period's first
+										' bar, so one is taken off; the result is then clamped to
+										' the valid records.
+										lRecNext = (lRecNext Xor -1) - 1
 										If lRecNext < 0 Then lRecNext = 0
 										If lRecNext > moDP.NumRec - 1 Then lRecNext = moDP.NumRec - 1
 										If lRecNext > afOpen.Length - 1 Then lRecNext = afOpen.Length - 1
@@ -603,16 +604,17 @@ Partial Public Class CChart
 
 			'convert all of the signals from mlDP records to records on this course
 			For lFirstSig = 0 To lNumSig - 1
-				lLine = mnFIBAREAWIDTHPX
+				lLine = 12
 
 				'look up the record on the
 				lTempRec = moDP.FindRecordByDate(rDP.Date(anRec(lFirstSig)))
 				'if the record lookup worked
-				If lTempRec > 0 Then
+				If lTempRec >= 0 Then
 					lLine = 13
 					'copy the new record and the entire structure
 					alTBO(lSig) = moDP.TBO(lTempRec)
 					anSig(lSig) = anSig(lFirstSig)
+					anRec(lSig) = lTempRec
 					'increase the signal counter
 					lSig += 1
 				End If
@@ -628,6 +630,7 @@ Partial Public Class CChart
 				If lNumSig <> lSig Then
 					ReDim Preserve alTBO(lSig - 1)
 					ReDim Preserve anSig(lSig - 1)
+					ReDim Preserve anRec(lSig - 1)
 				End If
 			End If
 			lNumSig = lSig
@@ -1216,7 +1219,7 @@ Partial Public Class CChart
 				lTBO1 = mlTBOLeftDate
 			End If
 		Else
-			GetTradingLine = False
+			Return False
 		End If
 
 		GetTradingLine = True
