@@ -246,7 +246,7 @@ Partial Public Class CChart
 				' For candle charts, the open-offset range starts one record later than the X and
 				' status ranges.
 				Dim lnOffset As Integer = TIIf(mnChartType = enuChartType.enuChartTypeCandle, 1, 0)
-				moPicture.DrawBufferEx(mlBarBuffer, ma_mlArrayX(lnLeftRecNum), ma_mlArrayX(lnRightRecNum + 1 - 1) - ma_mlArrayX(lnLeftRecNum), ma_mlArrayOpen(lnLeftRecNum + lnOffset), ma_mlArrayOpen(lnRightRecNum + 1 - 1) - ma_mlArrayOpen(lnLeftRecNum + lnOffset), ma_mlArrayStatus(lnLeftRecNum), ma_mlArrayStatus(lnRightRecNum + 1 - 1) - ma_mlArrayStatus(lnLeftRecNum))
+				moPicture.DrawBufferEx(mlBarBuffer, ma_mlArrayX(lnLeftRecNum), ma_mlArrayX(lnRightRecNum + 1) - ma_mlArrayX(lnLeftRecNum), ma_mlArrayOpen(lnLeftRecNum + lnOffset), ma_mlArrayOpen(lnRightRecNum + 1) - ma_mlArrayOpen(lnLeftRecNum + lnOffset), ma_mlArrayStatus(lnLeftRecNum), ma_mlArrayStatus(lnRightRecNum + 1) - ma_mlArrayStatus(lnLeftRecNum))
 
 				If ((mbVolumeVisible = True) And (mbShowVolumeData = True)) Then
 					' The volume buffer is addressed by record index, one unit per record.
@@ -533,7 +533,7 @@ Partial Public Class CChart
 						If oPlottable.NumLines >= 1 Then
 							' Use the color for the first line of this plottable.
 							lnColor = oPlottable.LineColor(0) And &HFFFFFF
-							lnColor = lnColor Or mlEXITCOLOR
+							lnColor = lnColor Or &HFF000000
 						Else
 							' No visible plots are available so use the default caption text color.
 							lnColor = mlColorText
@@ -619,8 +619,8 @@ Partial Public Class CChart
 			GraphDeleted(oGraph)
 		Next
 
-		' This overwrites the flag, so with no removals it ends False even if it was True before.
-		mbDirtyGraphs = colEmptyGraphs.Count > 0
+		' The flag is set when graphs were removed; a flag that was already True stays True.
+		mbDirtyGraphs = mbDirtyGraphs OrElse (colEmptyGraphs.Count > 0)
 
 	End Sub
 
