@@ -65,7 +65,7 @@ Partial Public Class CChart
                 ' Only in this overload is the template updated and the plot registered, and only
                 ' when bDraw is True.
                 Call moTemplate.UpdateTemplate(CType(oSystemPlot.GetChild, IZalviRo))
-                mcolPlots.Remove(CType(oPlottable, IOTSystemPlotEx))
+                mcolPlots.Remove(oSystemPlot)
                 mcolPlots.Add(oSystemPlot)
                 'Update the PlotArea field in the Template.  The field will change if the user switches the plot
                 'from say the Penteract Chart to the Indicator1 Chart or vice versa.
@@ -80,8 +80,8 @@ Partial Public Class CChart
 
             End If
 
-            For Each oSystemPlot In mcolPlots
-                oSystemPlot.Selected = False
+            For Each oOtherPlot As IOTSystemPlotEx In mcolPlots
+                oOtherPlot.Selected = False
             Next
 
             mbDirty = True 'Something changed on the chart
@@ -258,6 +258,7 @@ Partial Public Class CChart
         Dim sIndicatorName As String = oSystemPlot.ProgID.Substring(oSystemPlot.ProgID.LastIndexOf(".") + 1)
         oFrmAddQuickIndicator = New frmAddQuickIndicator
         oFrmAddQuickIndicator.EditIndicator(sIndicatorName)
+        oFrmAddQuickIndicator.Dispose()
     End Sub
     Private Sub DeleteQuickIndicatorPlot(ByVal oSystemPlot As IOTSystemPlotEx)
         Dim sIndicatorName As String = oSystemPlot.ProgID.Substring(oSystemPlot.ProgID.LastIndexOf(".") + 1)
@@ -286,7 +287,7 @@ Partial Public Class CChart
 
         Try
 
-            Dim frmPlotSetting As New frmPlottableSettings
+            Using frmPlotSetting As New frmPlottableSettings
 
             If Not oSystemPlot.GetChild Is Nothing AndAlso TypeOf oSystemPlot.GetChild Is IZalviRo Then
 
@@ -343,6 +344,7 @@ Partial Public Class CChart
                 Exit Sub
 
             End If
+            End Using
 
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfo)
