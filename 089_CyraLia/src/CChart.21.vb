@@ -47,26 +47,26 @@ Partial Public Class CChart
                 End If
 
                 ' Top edge: subtracting nHalfWidth from fY1 moves it outward for positive offsets.
-                DrawClipLine(bAllowMargin, fX1 - nHalfWidthRight, fY1 - nHalfWidth, fX2 + nHalfWidthRight, fY1 - nHalfWidth, lColor, lArea, mnLineStyle)
+                DrawClipLine(bAllowMargin, fX1 - nHalfWidthRight, fY1 - nHalfWidth, fX2 + nHalfWidthRight, fY1 - nHalfWidth, lColor, lArea, nLineStyle)
 
                 ' Bottom edge: adding nHalfWidth to fY2 moves it outward. Its right end goes one
                 ' unit further than the top edge's right end.
-                DrawClipLine(bAllowMargin, fX1 - nHalfWidthRight, fY2 + nHalfWidth, fX2 + nHalfWidthRight + 1, fY2 + nHalfWidth, lColor, lArea, mnLineStyle)
+                DrawClipLine(bAllowMargin, fX1 - nHalfWidthRight, fY2 + nHalfWidth, fX2 + nHalfWidthRight + 1, fY2 + nHalfWidth, lColor, lArea, nLineStyle)
 
                 ' Right edge: it moves outward by adding to fX2 and is lengthened by
                 ' nHalfWidthRight in y.
-                DrawClipLine(bAllowMargin, fX2 + nHalfWidth, fY1 - nHalfWidthRight, fX2 + nHalfWidth, fY2 + nHalfWidthRight, lColor, lArea, mnLineStyle)
+                DrawClipLine(bAllowMargin, fX2 + nHalfWidth, fY1 - nHalfWidthRight, fX2 + nHalfWidth, fY2 + nHalfWidthRight, lColor, lArea, nLineStyle)
 
                 ' Left edge: it moves outward by subtracting from fX1.
-                DrawClipLine(bAllowMargin, fX1 - nHalfWidth, fY1 - nHalfWidthRight, fX1 - nHalfWidth, fY2 + nHalfWidthRight, lColor, lArea, mnLineStyle)
+                DrawClipLine(bAllowMargin, fX1 - nHalfWidth, fY1 - nHalfWidthRight, fX1 - nHalfWidth, fY2 + nHalfWidthRight, lColor, lArea, nLineStyle)
             Next nIndex
         Else
             ' Widths of 0 or 1 draw the corners as given, without sorting, so either corner order
             ' works.
-            DrawClipLine(bAllowMargin, fX1, fY1, fX2, fY1, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX1, fY2, fX2, fY2, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX1, fY1, fX1, fY2, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX2, fY1, fX2, fY2, lColor, lArea, mnLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY1, fX2, fY1, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY2, fX2, fY2, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY1, fX1, fY2, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX2, fY1, fX2, fY2, lColor, lArea, nLineStyle)
         End If
     End Sub
 
