@@ -525,7 +525,7 @@ Partial Public Class CChart
             ' This runs before the dialog reads moTemplate, so the dialog starts from whatever
             ' template is current after the switch.
             SwitchToCustomIfApplicable()
-            Dim oDlg As New frmTradeScopeSettings
+            Using oDlg As New frmTradeScopeSettings
             oDlg.Initialize(moTemplate)
             If oDlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 oDlg.GetValues(moTemplate)
@@ -533,7 +533,7 @@ Partial Public Class CChart
                 ' the dialog actually changed it.
                 If moTemplate.Dirty Then moTemplate.Save()
             End If
-            oDlg.Dispose()
+            End Using
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMessage)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
