@@ -89,7 +89,7 @@ Partial Public Class CChart
 		Set(ByVal oTemplate As CChartTemplate)
 			' The old template may be Nothing on first assignment, so it is checked before its
 			' Custom flag is read.
-			If (Not moTemplate Is Nothing) Then
+			If (Not moTemplate Is Nothing) AndAlso (Not moTemplate Is oTemplate) Then
 				'Dispose of any old custom template:
 				If (moTemplate.Custom = True) Then
 					moTemplate.Dispose()
