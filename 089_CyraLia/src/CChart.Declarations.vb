@@ -564,7 +564,7 @@ Public Partial Class CChart
         ' with a dash length of 1 gives 10 slots and draws slots 1, 3, 5, 7 and 9.
         nDashes = CInt(Math.Abs(fX2 - fX1) / fDashLen)
         For i = 1 To nDashes Step 2
-            moPicture.Line(0, fX1 + fDashLen * (i - 1), fY1, fX1 + fDashLen * i, fY1, lLineColor)
+            moPicture.Line(0, fX1 + Math.Sign(fX2 - fX1) * fDashLen * (i - 1), fY1, fX1 + Math.Sign(fX2 - fX1) * fDashLen * i, fY1, lLineColor)
             ' lNumLines is added to, not reset, so the caller's running count is kept.
             lNumLines = lNumLines + 1
         Next i
@@ -622,9 +622,11 @@ Public Partial Class CChart
                     End If
                 End If
 
-                RemoveTemplatePlot(oPlot)
-                moTemplate.Refresh()
-                moTemplate.Save()
+                bDeleted = RemoveTemplatePlot(oPlot)
+                If bDeleted Then
+                    moTemplate.Refresh()
+                    moTemplate.Save()
+                End If
                 Exit For
             End If
         Next oPlot
