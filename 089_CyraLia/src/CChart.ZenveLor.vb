@@ -441,7 +441,7 @@ Partial Public Class CChart
 
         'Draw the text in this scale (Area) even though some part of it can not be seen.
         If Not bOut Or (nFormat And TEXTURESIZE) = TEXTURESIZE Then
-            moPicture.Text(sText, fUX, fUY, fTextWidth, fTextHeight, vColor, oFont, nFormat)
+            moPicture.Text(sText, fUX, fUY, fRight - fLeft, fBottom - fTop, vColor, oFont, nFormat)
 
             'Now draw the part that can be seen: This might overwrite the last drawing, but it
             'seems to be not so important as fairly rare event, and drawing anyway in current scale
