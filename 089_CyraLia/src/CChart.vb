@@ -157,10 +157,12 @@ Partial Public Class CChart
     ReLoadGraphs()
     mbDirtyGraphs = True
     DrawGraphs()
-    moPicture.DrawBuffer(mlGraphBuffer)
-    goBrokerManager.DrawBuffers(msChartID)
+    If moPicture IsNot Nothing Then
+      moPicture.DrawBuffer(mlGraphBuffer)
+      goBrokerManager.DrawBuffers(msChartID)
 
-    moPicture.Refresh()
+      moPicture.Refresh()
+    End If
   End Sub
 
   Private Sub IOTGraphNotify_NotifyGraphDeleted(ByVal oGraph As ZenveLor.IOTGraph) Implements IOTGraphNotify.NotifyGraphDeleted
