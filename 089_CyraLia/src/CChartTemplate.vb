@@ -364,6 +364,7 @@ Imports ZenveLor.modOTError
             End Try
         End Get
         Set(bShowBidAsk As Boolean)
+            mbDirty = mbDirty Or (bShowBidAsk <> mbShowBidAsk)
             mbShowBidAsk = bShowBidAsk
         End Set
     End Property
