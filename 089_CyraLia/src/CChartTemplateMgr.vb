@@ -326,7 +326,7 @@ Public Class CChartTemplateMgr
                 oTemplate = New CChartTemplate
                 Call oTemplate.Initialize(sPath, sName, "Ini", True)
 
-                Call AddTemplate(sPath, oTemplate)
+                Call AddTemplate(System.IO.Path.GetDirectoryName(sPath), oTemplate)
 
             End If
 
