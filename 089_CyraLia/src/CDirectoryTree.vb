@@ -262,7 +262,7 @@ Partial Public Class CDirectoryTree
 				
 			Else
 				
-				oItem = New CDirectoryTree(oDir, sPath, sName, bDirectory)
+				oItem = New CDirectoryTree(oDir, System.IO.Path.Combine(oDir.FullPath, sName), sName, bDirectory)
 				oDir.Add(oItem)
 				
 				Add = oItem
