@@ -76,13 +76,13 @@ Public Class CEasySetup
 
             Dim oThisCol As CEasySetupColumn
             Dim oThatCol As IEasySetupColumn = Nothing
+            Dim nIndex As Integer = 0
             For Each oThisCol In Columns
-                ' When the other setup lacks one of this setup's ordinals, this setup sorts first.
-                If oSetup.TryGetColumn(oThisCol.Ordinal, oThatCol) = False Then
-                    CompareTo = -1
-                    Exit Function
-                End If
-                nCompare = oThisCol.CompareTo(oThatCol)
+                ' Both lists are in ordinal order, so columns are compared by position, ordinal first.
+                oThatCol = oSetup.Columns(nIndex)
+                nIndex += 1
+                nCompare = oThisCol.Ordinal.CompareTo(DirectCast(oThatCol, CEasySetupColumn).Ordinal)
+                If nCompare = 0 Then nCompare = oThisCol.CompareTo(oThatCol)
                 If nCompare <> 0 Then
                     CompareTo = nCompare
                     Exit Function
@@ -505,14 +505,14 @@ Public Class CEasySetup
                     .WriteEndDocument()
                 End With
 
-                If File.Exists(sFile) Then
-                    File.Delete(sFile)
-                End If
-
                 oWriter.Close()
                 ' Setting the writer to Nothing after closing keeps Finally from closing it a
                 ' second time. If an earlier step fails, Finally closes it.
                 oWriter = Nothing
+
+                If File.Exists(sFile) Then
+                    File.Delete(sFile)
+                End If
 
                 FileSystem.Rename(sTmp, sFile)
 
