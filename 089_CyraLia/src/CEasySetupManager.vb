@@ -107,10 +107,10 @@ Public Class CEasySetupManager
             If TypeOf obj IsNot CEasySetupManager Then Return -1
             oSetupManager = CType(obj, CEasySetupManager)
 
-            nCompare = msDefaultSetup.CompareTo(oSetupManager.DefaultSetup)
+            nCompare = String.Compare(msDefaultSetup, oSetupManager.DefaultSetup)
             If nCompare <> 0 Then Return nCompare
 
-            nCompare = msGlobalDefaultSetup.CompareTo(oSetupManager.GlobalDefaultSetup)
+            nCompare = String.Compare(msGlobalDefaultSetup, oSetupManager.GlobalDefaultSetup)
             If nCompare <> 0 Then Return nCompare
 
             nCompare = UseDefaultSetupWhenNoSignal.CompareTo(oSetupManager.UseDefaultSetupWhenNoSignal)
@@ -402,6 +402,8 @@ Public Class CEasySetupManager
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Finally
+            If oForm IsNot Nothing Then oForm.Dispose()
         End Try
     End Function
 
@@ -1031,7 +1033,7 @@ Public Class CEasySetupManager
             msGlobalDefaultSetup = GetXMLValue(oDefaults, "@DefaultSetup")
             mbUseDefaultSetupWhenNoSignal = TIIf(GetXMLValue(oDefaults, "@UseDefaultSetupWhenNoSignal") = Boolean.TrueString, True, False)
 
-            If mnSetupFileVersion = 3 AndAlso String.Compare(msDefaultSetup, "MTC", True) = 0 Then
+            If mnSetupFileVersion = 3 AndAlso String.Compare(msGlobalDefaultSetup, "MTC", True) = 0 Then
                 '* Since "MTC" setup was deprecated, force the global default setup to "EZ".
                 msGlobalDefaultSetup = "EZ"
             End If
