@@ -119,11 +119,14 @@ Public Class CMoneyZone
             ' Analysis runs only while the form exists; call ShowUI first.
             If moFrm Is Nothing Then Exit Sub
             goMouse.Busy()
-            ' All outputs are ByRef and are always reset inside, so stale results from a previous
-            ' symbol never reach the form.
-            GetMoneyZoneData(sSymbol, sCountry, sExchange, nSymbolType, bReloadData, sName, oDP, asTitle, colRange, colTicks, colVAPTicks, nValueRangeLow, nValueLine, nValueRangeHigh, nStartRec, nEndRec)
-            moFrm.UpdateInfo(oDP, sName, Me, asTitle, colRange, colTicks, colVAPTicks, nValueRangeLow, nValueLine, nValueRangeHigh, nStartRec, nEndRec)
-            goMouse.Done()
+            Try
+                ' All outputs are ByRef and are always reset inside, so stale results from a previous
+                ' symbol never reach the form.
+                GetMoneyZoneData(sSymbol, sCountry, sExchange, nSymbolType, bReloadData, sName, oDP, asTitle, colRange, colTicks, colVAPTicks, nValueRangeLow, nValueLine, nValueRangeHigh, nStartRec, nEndRec)
+                moFrm.UpdateInfo(oDP, sName, Me, asTitle, colRange, colTicks, colVAPTicks, nValueRangeLow, nValueLine, nValueRangeHigh, nStartRec, nEndRec)
+            Finally
+                goMouse.Done()
+            End Try
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sError, False)
