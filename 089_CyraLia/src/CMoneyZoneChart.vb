@@ -460,6 +460,11 @@ Friend Class CMoneyZoneChart
             For k As Integer = 0 To mnNUMPLOTS - 1
                 ' fill the background and dividers onto the background buffer
                 moPicture.ClearBuffer(manBackBuffer(k))
+                moPicture.ClearBuffer(manTPOBuffer(k))
+                moPicture.ClearBuffer(manTPOScaleBuffer(k))
+                moPicture.ClearBuffer(manCountScaleBuffer(k))
+                moPicture.ClearBuffer(manTitleBuffer(k))
+                moPicture.ClearBuffer(manBarBuffer(k))
                 'Ready for the drawing
                 'Drawing No Historical Data Available
                 If ((matScales(enuChartArea.enuChartAreaWholeArea0 + k).tDevScale.fWidth > 0) And (matScales(enuChartArea.enuChartAreaWholeArea0 + k).tDevScale.fHeight > 0)) Then
@@ -529,7 +534,7 @@ Friend Class CMoneyZoneChart
             For lPlotID As Integer = 0 To mnNUMPLOTS - 1
                 ' Plots whose range was set to Nothing add nothing to the shared price axis.
                 ' All three panels use the same minimum and maximum, so their rows line up.
-                If mcolRange.Item(lPlotID) IsNot Nothing Then
+                If mcolRange.Item(lPlotID) IsNot Nothing AndAlso mcolRange.Item(lPlotID).Length > 0 Then
                     If bFirstLoop Then
                         'we need to first assign value in the first record of that day for the min and max price
                         fMinPrice = mcolRange.Item(lPlotID)(0)
@@ -975,7 +980,7 @@ Friend Class CMoneyZoneChart
         sPrice = Microsoft.VisualBasic.Strings.Format(fPrice, "#,###,###,###,##0.00000")
 
         'Get ride of any 0's at the end of the string
-        While Right(sPrice, 1) = "0" And (Len(sPrice) - InStr(sPrice, ".")) > 1
+        While Right(sPrice, 1) = "0" And (Len(sPrice) - InStr(sPrice, ".")) > 2
             ' in VB.NET, we send start index and end index to specified length.
             sPrice = sPrice.Substring(0, Len(sPrice) - 1)
         End While
@@ -1156,7 +1161,7 @@ Friend Class CMoneyZoneChart
 
             ' calculate the size of the price scale required
             ' Specify Price Panel (price bar) + Price scale
-            fTempPriceHeight = DrawTPOScale(nPlot, False, mcolRange.Item(nPlot), manValueRangeLow(nPlot), manValueLine(nPlot), manValueRangeHigh(nPlot))
+            fTempPriceHeight = DrawTPOScale(nPlot, False, If(mcolRange.ContainsKey(nPlot), mcolRange.Item(nPlot), Nothing), manValueRangeLow(nPlot), manValueLine(nPlot), manValueRangeHigh(nPlot))
 
             ' Specify Title Panel ... get height of title
 
@@ -1220,9 +1225,9 @@ Friend Class CMoneyZoneChart
     ''' </summary>
     Private Sub CreatePictureScales()
         'Create the scales for the larger drawing areas
-        ReDim manTPOScale(2) 'new for plot 1,2
-        ReDim manTPOScaleScale(2) 'new for plot 1,2
-        ReDim manBarScale(2) 'new for plot 1,2
+        ReDim Preserve manTPOScale(2) 'new for plot 1,2
+        ReDim Preserve manTPOScaleScale(2) 'new for plot 1,2
+        ReDim Preserve manBarScale(2) 'new for plot 1,2
         'Database plot
         For nPlot As Integer = 0 To 2
 
