@@ -36,7 +36,7 @@ Public Class CQuickStart
 		Const sCategory As String = "General"
 
 		Dim sNativeInfo As String = String.Empty
-		Dim oDlg As frmMsgBoxDontShowAgain
+		Dim oDlg As frmMsgBoxDontShowAgain = Nothing
 		Dim eDlgRet As frmMsgBoxDontShowAgain.enumQuestionResult
 		Dim bDontAsk As Boolean
 		Dim bRet As Boolean
@@ -59,10 +59,13 @@ Public Class CQuickStart
 				End If
 
 				bRet = (eDlgRet = frmMsgBoxDontShowAgain.enumQuestionResult.enuYes)
-				oDlg.Dispose()
 			End If
 		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+		Finally
+			If oDlg IsNot Nothing Then
+				oDlg.Dispose()
+			End If
 		End Try
 
 		GetDisplayQuickStart = bRet
