@@ -91,13 +91,17 @@ Public Class CSymbolImport
             ' The connection opened above stays open while the form is shown and is closed on
             ' cancel here or after the import.
             If Not frm.Display(Me, nImportType, sTable, sField) Then
+                frm.Dispose()
                 CloseFile()
                 Exit Sub
             End If
+            frm.Dispose()
 
             goMouse.Busy()
+            Try
             colBadSymbols = New SortedList(Of String, String)
             Dim colSymbols As SortedList(Of String, tSymbol) = GetSymbols(sFile, sTable, sField, nImportType, colBadSymbols)
+            If colSymbols Is Nothing Then colSymbols = New SortedList(Of String, tSymbol)
             goProcess.ProcessPercent = 0
             For nSymbol = 0 To colSymbols.Count - 1
                 ' The status text is refreshed on every tenth item only.
@@ -118,7 +122,10 @@ Public Class CSymbolImport
             Next
             goProcess.ProcessMajor = TL("Adding symbols to focus list done.")
             goProcess.ProcessPercent = 100
-            goMouse.Done()
+            Finally
+                goMouse.Done()
+                CloseFile()
+            End Try
 
             'report un-imported symbols
             For nSymbol = 0 To colBadSymbols.Count - 1
@@ -127,8 +134,6 @@ Public Class CSymbolImport
             Next
 
             If sErrList <> "" Then MsgBox(TL("Unable to import the following symbols because they don't exist in the database: ") & sErrList, MsgBoxStyle.Information, Nothing)
-
-            CloseFile()
 
             Exit Sub
 
@@ -263,7 +268,7 @@ Public Class CSymbolImport
                     t_Sym = GetTextSymbols(sFile, colBadSymbols)
             End Select
 
-            If t_Sym.Count() = 0 Then
+            If t_Sym Is Nothing OrElse t_Sym.Count() = 0 Then
                 Return tempSymbolsByArray ' return empty array
             End If
 
@@ -395,6 +400,7 @@ Public Class CSymbolImport
                 ' the order is 1, 10, 11, 12, 2, 3 and so on.
                 ReadFields.Add(nFields, fld.Name)
             Next
+            rs.Close()
         End If
 
     End Function
@@ -427,7 +433,11 @@ Public Class CSymbolImport
             End If
 
             'Fill colsymbols recordset
-            Return ProcessTable(rsTable, sField, colBadSymbols)
+            Try
+                Return ProcessTable(rsTable, sField, colBadSymbols)
+            Finally
+                rsTable.Close()
+            End Try
 
 
         End If
@@ -524,7 +534,7 @@ Public Class CSymbolImport
             ' for QATS 3177, "Proces Records, x of y records"
             goProcess.ProcessPercent = 0
             Dim clsSymbol As New VTProcess110.CSymbol
-            rsTable.MoveFirst()
+            If Not (rsTable.BOF And rsTable.EOF) Then rsTable.MoveFirst()
 
             ' Stopping on gbExit returns the symbols gathered so far.
             While (Not rsTable.EOF) And (Not goGlobals.gbExit)
@@ -668,7 +678,7 @@ Public Class CSymbolImport
                 ' Plain fields are trimmed but not uppercased, so "ibm" and "IBM" become two
                 ' entries here, unlike table imports.
                 sFieldName = Trim(sFields(nField))
-                ImportSymbol(colSymbols, sFieldName, colBadSymbols)
+                If sFieldName <> "" Then ImportSymbol(colSymbols, sFieldName, colBadSymbols)
             Next
         Else
             tSym.sSymbol = ""
