@@ -246,29 +246,31 @@ Public Class CTesting
             ' Every tab is selected once first, then index 3, the Indicators tab.
             oChartOptionsFrm.tabsMain.SelectedIndex = 3 'Indicators
 
-            lNumFailed = 0
+            Dim lNumDupFailed As Integer = 0
 
             For lNumOption = 0 To 4
                 ' We test with uncheck and check an indicator several times
                 oChartOptionsFrm.TestDuplicateIndicator()
             Next
 
-            ' After the loop the counter is 5. lNumTests and lNumFailed are assigned here rather
-            ' than added to, so the caller's running totals are replaced.
-            lNumTests = lNumOption
+            ' After the loop the counter is 5. It is added to lNumTests, and failures are added to
+            ' lNumFailed below, so the caller's running totals are kept.
+            lNumTests = lNumTests + lNumOption
 
 
             oTemplate.GetPlots(colPlots)
             lNumPlotsEnd = colPlots.Count
             colPlots.Dispose()
+            oChartOptionsFrm.Dispose()
 
 
             'Check if there are no new plots created
-            lNumFailed = lNumTests - (lNumPlotsEnd - lNumPlotsStart)
+            lNumDupFailed = lNumOption - (lNumPlotsEnd - lNumPlotsStart)
 
-            If lNumFailed > 0 Then
+            If lNumDupFailed > 0 Then
+                lNumFailed = lNumFailed + lNumDupFailed
                 If bErrorOnFailure Then
-                    Throw New Exception("TestDuplicatePlots: Failed number: " & lNumFailed.ToString)
+                    Throw New Exception("TestDuplicatePlots: Failed number: " & lNumDupFailed.ToString)
                 End If
             End If
 
@@ -814,7 +816,7 @@ Public Class CTesting
                         ' fMinValue. For example, 100 against 101.5 gives 0.015, which is over
                         ' 0.01 and fails. A zero fMinValue skips the check to avoid dividing by
                         ' zero.
-                        If fMinValue <> 0 AndAlso (Math.Abs(afVals(oDP.NumRec - 1) - fMinValue) / fMinValue > 0.01) Then
+                        If fMinValue <> 0 AndAlso (Math.Abs(afVals(oDP.NumRec - 1) - fMinValue) / Math.Abs(fMinValue) > 0.01) Then
                             lNumFailed = lNumFailed + 1
                             Call Log("TestMeasurement: " & oMeasure.Name & "; TransformAll and Transform return different values!")
                             If bErrorOnFailure Then
@@ -856,7 +858,7 @@ Public Class CTesting
                 'Now call plot, which fills oSystemPlot
                 For lStartDataset = 0 To oDP.NumRec - 1
                     oDPCopy = CType(CType(oDP, COTDPBase).Copy(lStartDataset), CNSDPBase)
-                    oMeasure.Plot(oDP, oIndiLib, oSystemPlot)
+                    oMeasure.Plot(oDPCopy, oIndiLib, oSystemPlot)
                 Next lStartDataset
 
 
