@@ -265,7 +265,7 @@ Friend Class ComboBoxTree
         Return False
     End Function
 
-    Private Sub UserControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub UserControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize, MyBase.Move
         Dim sProcName As String = String.Empty
         ' FilterNativeException runs as an exception filter, before the stack unwinds, so
         ' GetExceptionPointers still describes the exception being thrown. Only exceptions the
@@ -314,6 +314,7 @@ Friend Class ComboBoxTree
             ' which only cover the combo box. When the parent becomes Nothing, the tree is removed
             ' as well.
             ComboBox.TreeView.Parent = Parent
+            MyBase.OnParentChanged(e)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
             ' Log special exception
@@ -368,6 +369,7 @@ Friend Class ComboBoxTree
         ' the DefaultValue on BackColor.
         MyBase.BackColor = System.Drawing.SystemColors.Window
         ComboBox.BackColor = MyBase.BackColor
+        MyBase.OnCreateControl()
     End Sub
 
     Private Sub ComboBoxTree_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
