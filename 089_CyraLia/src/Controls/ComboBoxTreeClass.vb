@@ -121,8 +121,8 @@ Partial Friend Class ComboBoxTreeClass
 
 			Try
 				Node = DirectCast(Items(e.Index), TreeNodeEx)
-				e.DrawFocusRectangle()
 				e.DrawBackground()
+				e.DrawFocusRectangle()
 
 				X = e.Bounds.Left
 				If TreeView.ImageList IsNot Nothing Then
@@ -145,7 +145,9 @@ Partial Friend Class ComboBoxTreeClass
 						Rect = Nothing
 					End If
 				End If
-				e.Graphics.DrawString(Node.TreeNode.Text, Font, New SolidBrush(e.ForeColor), X, e.Bounds.Top + 2)
+				Using TextBrush As New SolidBrush(e.ForeColor)
+					e.Graphics.DrawString(Node.TreeNode.Text, Font, TextBrush, X, e.Bounds.Top + 2)
+				End Using
 
 			Catch ex As Exception
 				Throw ex
