@@ -84,12 +84,14 @@ Partial Friend Class ComboBoxTree_ComboBox
                 Me.Items.Clear()
                 RaiseEvent AfterSelect()
             Else
-                Me.Items.Clear()
-                Me.Items.Add(New TreeNodeEx(Value))
-                SelectedIndex = 0
                 ' Setting SelectedNode raises the tree's select events, so BeforeSelect and
                 ' AfterSelect reach callers through the handlers below.
                 TreeView.SelectedNode = Value
+                If TreeView.SelectedNode Is Value Then
+                    Me.Items.Clear()
+                    Me.Items.Add(New TreeNodeEx(Value))
+                    SelectedIndex = 0
+                End If
             End If
         End Set
     End Property
@@ -169,8 +171,8 @@ Partial Friend Class ComboBoxTree_ComboBox
                     Dim rect As Rectangle
                     Dim left As Int32
 
-3:                  .DrawFocusRectangle()
-4:                  .DrawBackground()
+3:                  .DrawBackground()
+4:                  .DrawFocusRectangle()
 
 5:                  left = .Bounds.Left
 
@@ -191,7 +193,9 @@ Partial Friend Class ComboBoxTree_ComboBox
 18:                     End If
 19:                 End If
 
-20:                 .Graphics.DrawString(tn.TreeNode.Text, Me.Font, New SolidBrush(.ForeColor), left, .Bounds.Top + 2)
+20:                 Using textBrush As New SolidBrush(.ForeColor)
+                        .Graphics.DrawString(tn.TreeNode.Text, Me.Font, textBrush, left, .Bounds.Top + 2)
+                    End Using
 
 21:             End With
             Catch ex As Exception
@@ -252,6 +256,8 @@ Partial Friend Class ComboBoxTree_ComboBox
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
         Dim sMsg As String = String.Empty
 
+        MyBase.OnKeyDown(e)
+
         Try
             If e.KeyCode = Keys.Up OrElse e.KeyCode = Keys.Down Then
                 If e.Modifiers = Keys.Alt Then
@@ -274,6 +280,8 @@ Partial Friend Class ComboBoxTree_ComboBox
     ''' </summary>
     Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
         Dim sMsg As String = String.Empty
+
+        MyBase.OnClick(e)
 
         Try
 1:          If DroppedDown = True Then
