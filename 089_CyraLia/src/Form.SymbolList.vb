@@ -127,7 +127,6 @@ Partial Public Class frmSymbolList
 
                 'Loop thru month
                 Do While Month(Base) = nMonth
-                    Base = Base.AddDays(1)
                     If Weekday(Base, FirstDayOfWeek.Monday) = DayOfWeek Then
                         'We found one, is it the nth
                         SearchDate = Base
@@ -137,6 +136,7 @@ Partial Public Class frmSymbolList
                             Exit Function
                         End If
                     End If
+                    Base = Base.AddDays(1)
                 Loop
 
                 'We didn't get it. Make sure we went beyond FND, if so
