@@ -18,6 +18,8 @@ Friend Class ctlRTActions
         lblStatusLeft.Text = sStatusLeft
         lblStatusRight.Text = sStatusRight
         cmdTrain.Enabled = bTrainable
+        cmdTrain.Visible = bTrainable
+        lblTrain.Visible = bTrainable
         lblTrainDate.Visible = bTrainable
         ' A default Date (MinValue) means no training date and shows as empty text.
         lblTrainDate.Text = IIf(dTrainable = CDate(Nothing), "", dTrainable.ToShortDateString)
