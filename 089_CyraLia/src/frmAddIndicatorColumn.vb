@@ -71,7 +71,6 @@ Public Class frmAddIndicatorColumn
 
             sSettings = VelnoMex.CProfile.BuildIndicatorColumnSettings(True, sLibrary, "", osos.Symbol, _
                             osos.NumParameters, sParamNames, ptParamTypes, snParamValues, sParamStr, bLowerArray)
-            osos.Dispose()
             Me.Dispose()
             GetNewIndicatorInfo = True
 
@@ -104,7 +103,7 @@ Public Class frmAddIndicatorColumn
                 End If
             Next n
 
-            Me.cmbLibrary.SelectedText = sName
+            Me.cmbLibrary.SelectedIndex = Me.cmbLibrary.FindStringExact(sName)
             ' With no selection, the first entry is chosen, which is the alphabetically first one
             ' because the combo is Sorted. An empty list makes this throw into the handler.
             If Me.cmbLibrary.SelectedIndex = -1 Then Me.cmbLibrary.SelectedIndex = 0
