@@ -552,6 +552,7 @@ Partial Friend Class frmChartOptions
       ' A stop with no lines has no styles to edit, so the dialog is not shown.
       If oPlottable.NumLines = 0 Then
          MsgBox(TL("%1 stop doesn't plot, so no line's styles can be edited.", oPlottable.Name), MsgBoxStyle.Information, TL("Edit Stop"))
+         oPlottable.Dispose()
          Exit Sub
       End If
 
