@@ -237,8 +237,6 @@ Public Class frmCommodity
             txtPFactor.Text = CStr(tCommodity.fPfactor)
             txtQuotedIn.Text = tCommodity.sQuotedIn
             txtTypicalPrice.Text = CStr(tCommodity.fTypical)
-            cmbDaySession.SelectedIndex = CInt(cmbDaySession.FindString(tCommodity.sDaySession))
-            cmbNightSession.SelectedIndex = CInt(cmbNightSession.FindString(tCommodity.sNigntSession))
             txtGroup_Spread.Text = tCommodity.tSymbol.sGroup
         Else
             ' "0.##########" shows up to ten decimals with no trailing zeros and never uses
@@ -258,6 +256,10 @@ Public Class frmCommodity
         ' first entry. Running SelectExchange afterwards puts the stored exchange back.
         SelectCountry(tCommodity.tSymbol.sCountry)
         SelectExchange(tCommodity.tSymbol.sExchange)
+        If (mbCommodity = True) Then
+            cmbDaySession.SelectedIndex = CInt(cmbDaySession.FindString(tCommodity.sDaySession))
+            cmbNightSession.SelectedIndex = CInt(cmbNightSession.FindString(tCommodity.sNigntSession))
+        End If
     End Sub
     Private Sub SelectCountry(ByVal sCountryCode As String)
 
@@ -603,6 +605,7 @@ Public Class frmCommodity
     ''' </summary>
     Friend Sub ReSet()
 
+        SelectCountry(goTradePeriodMgr.DefaultCountry)
         SelectExchange(goTradePeriodMgr.DefaultExchange)
         If mbCommodity = True Then
             txtBrokerRoute.Text = ""
@@ -628,8 +631,6 @@ Public Class frmCommodity
         txtPip.Text = ""
         txtSymbol.Text = ""
         txtName.Text = ""
-
-        SelectCountry(goTradePeriodMgr.DefaultCountry)
     End Sub
 
 
