@@ -171,6 +171,16 @@ Public Class frmDataSettings
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
+            If chkDownloadEOD.Checked Then
+                If Not IsNumeric(txtMinutes.Text) Then
+                    MsgBox(TL("Please enter a valid value for ""Update EOD quotes"""), MsgBoxStyle.Exclamation)
+                    Exit Sub
+                ElseIf CInt(txtMinutes.Text) < 1 Then
+                    MsgBox(TL("Please enter a valid value for ""Update EOD quotes"""), MsgBoxStyle.Exclamation)
+                    Exit Sub
+                End If
+            End If
+
             If IsNumeric(txtMaxNumSymbols.Text) Then
                 If CDbl(txtMaxNumSymbols.Text) >= 100000 Then
                     MsgBox(TL("The value for 'maximum number of symbols' is too large. Please enter a number smaller than 100000."), MsgBoxStyle.Exclamation, TL("Invalid value"))
@@ -216,16 +226,6 @@ Public Class frmDataSettings
                 If mbOmniDataEOD Then
                     goGlobals.goIni.SaveData(INI_SECT_DATA, sServID & "_chkDemand", chkOnDemand.Checked)
                     goGlobals.goIni.SaveData(INI_SECT_DATA, sServID & "_cbBatchDownload", nBatchSymType)
-                End If
-            End If
-
-            If chkOnDemand.Checked Then
-                If Not IsNumeric(txtMinutes.Text) Then
-                    MsgBox(TL("Please enter a valid value for ""Update EOD quotes"""), MsgBoxStyle.Exclamation)
-                    Exit Sub
-                ElseIf CInt(txtMinutes.Text) < 1 Then
-                    MsgBox(TL("Please enter a valid value for ""Update EOD quotes"""), MsgBoxStyle.Exclamation)
-                    Exit Sub
                 End If
             End If
 
@@ -454,9 +454,9 @@ Public Class frmDataSettings
                 mbOmniData = False
             End If
 
-            bBatchDownload = IsBatchDownload()
             ' What OK saves is the choice the form shows (the designer's Real Time, or the user's click).
             If mbOmniData AndAlso Not mbInitializing Then mbOmniDataEOD = optOmnidataEOD.Checked
+            bBatchDownload = mbOmniData And mbOmniDataEOD
 
             bEndOfDay = oPlugins.EndOfDay(sService)
 
