@@ -156,18 +156,15 @@ Partial Public Class frmEditMapProperties
     End Sub
 
     ''' <summary>
-    ''' The property takes the opposite of the check box, and only unchecking the box marks the
+    ''' The box disables auto-sort, so the property takes its opposite; every click marks the
     ''' settings changed and redraws.
     ''' </summary>
     Private Sub chkAutoSortPlateCylinders_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkAutoSortPlateCylinders.Click
         Dim sProc As String = String.Empty
         Try
+            mbDirty = True
             goUserInterface.AutoSortPlateCylinders = Not chkAutoSortPlateCylinders.Checked
-
-            If Not chkAutoSortPlateCylinders.Checked Then
-                mbDirty = True
-                goUserInterface.Render()
-            End If
+            goUserInterface.Render()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
