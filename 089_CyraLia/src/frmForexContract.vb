@@ -46,10 +46,13 @@ Imports ZenveLor.modLocalize
 	
 	Private Sub frmForexContract_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		Dim sProcName As String = ""
+		Dim oOpenDB As CADOConnection = Nothing
+		Dim oReader As OleDbDataReader = Nothing
 		
 		Try
 			Dim oDBUtil As New CADOConnection(CADOConnection.FormatDSNJET(AppPath & "\Dlls\Vendors.otd"))
 			oDBUtil.Open()
+			oOpenDB = oDBUtil
 
 			With cmbSpotForwardRate
 				' The empty-code entry must stay at index 0. It is the default when nothing is
@@ -58,7 +61,7 @@ Imports ZenveLor.modLocalize
 
 				Dim lSQL As String
 				lSQL = "SELECT * FROM [ForexSpotForwardCodes] ORDER BY [Code] ASC"
-				Dim oReader As OleDbDataReader = oDBUtil.GetDataReaderEx(lSQL)
+				oReader = oDBUtil.GetDataReaderEx(lSQL)
 				Dim lCode As String
 				Dim lDesc As String
 				Do While oReader.Read
@@ -69,7 +72,7 @@ Imports ZenveLor.modLocalize
 				Loop
 				oReader.Close()
 
-				.SelectedValue = goGlobals.goIni.LoadData("FOREX", "DefaultSpotForward", CType(cmbSpotForwardRate.Items.Item(0), ListItem).oData)
+				SelectByCode(cmbSpotForwardRate, goGlobals.goIni.LoadData("FOREX", "DefaultSpotForward", CType(cmbSpotForwardRate.Items.Item(0), ListItem).oData))
 				' A saved code that is not in the list leaves no selection, so this falls back to
 				' the first entry.
 				If .SelectedIndex < 0 Then .SelectedIndex = 0
@@ -81,7 +84,7 @@ Imports ZenveLor.modLocalize
 
 				Dim lSQL As String
 				lSQL = "SELECT * FROM [ForexContributors] ORDER BY [Code] ASC"
-				Dim oReader As OleDbDataReader = oDBUtil.GetDataReaderEx(lSQL)
+				oReader = oDBUtil.GetDataReaderEx(lSQL)
 				Dim lCode As String
 				Dim lDesc As String
 				Do While oReader.Read
@@ -92,14 +95,18 @@ Imports ZenveLor.modLocalize
 				Loop
 				oReader.Close()
 
-				.SelectedValue = goGlobals.goIni.LoadData("FOREX", "DefaultContributor", CType(cmbContributor.Items.Item(0), ListItem).oData)
+				SelectByCode(cmbContributor, goGlobals.goIni.LoadData("FOREX", "DefaultContributor", CType(cmbContributor.Items.Item(0), ListItem).oData))
 				If .SelectedIndex < 0 Then .SelectedIndex = 0
 			End With
 
 
 			oDBUtil.Close()
+			oOpenDB = Nothing
 		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
+		Finally
+			If oReader IsNot Nothing AndAlso Not oReader.IsClosed Then oReader.Close()
+			If oOpenDB IsNot Nothing Then oOpenDB.Close()
 		End Try
     End Sub
 
@@ -121,6 +128,15 @@ Imports ZenveLor.modLocalize
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
+    End Sub
+
+    Private Sub SelectByCode(ByVal oCombo As System.Windows.Forms.ComboBox, ByVal oCode As Object)
+        For i As Integer = 0 To oCombo.Items.Count - 1
+            If CStr(CType(oCombo.Items.Item(i), VelnoMex.modAppUtils.ListItem).oData) = CStr(oCode) Then
+                oCombo.SelectedIndex = i
+                Exit Sub
+            End If
+        Next
     End Sub
 
     Private Function BuildForexContract() As String
