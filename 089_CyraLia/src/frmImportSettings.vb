@@ -96,6 +96,8 @@ Public Class frmImportSettings
             If (b07) Then
                 chkVBAScripts.Checked = False
                 chkVBAScripts.Enabled = False
+            Else
+                chkVBAScripts.Enabled = True
             End If
             ' Chart notes are unchecked and disabled whatever product is selected.
             chkNotes.Enabled = False
@@ -201,6 +203,7 @@ Public Class frmImportSettings
         Dim bResult As Boolean
 
         goMouse.Busy()
+        Try
 
         sProduct = cmbProduct.Text
         sInstallPath = modAppUtils.InstallPath(sProduct)
@@ -238,7 +241,9 @@ Public Class frmImportSettings
             bResult = ImportChartNotes(sInstallPath)
         End If
 
-        goMouse.Done()
+        Finally
+            goMouse.Done()
+        End Try
     End Sub
 
     ''' <summary>
@@ -484,9 +489,9 @@ Public Class frmImportSettings
                         fConfirm.Initialize(sTitle, TL(sQuestion, sName), sAdditionalInfo)
                         fConfirm.ShowDialog()
                         fConfirm.GetValues(bConfirmReplace, bAllowed, bCancel)
-                        If (bCancel) Then Return False
                         fConfirm.Dispose()
                         fConfirm = Nothing
+                        If (bCancel) Then Return False
                     Else
                         bAllowed = True
                     End If
