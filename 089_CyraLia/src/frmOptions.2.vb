@@ -334,7 +334,7 @@ Partial Public Class frmOptions
         'cmbFontSize
         '
         Me.cmbFontSize.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbFontSize.Items.AddRange(New Object() {"240", "320", "480", "600", "640", "800", "1024", "1200", "1280", "1600"})
+        Me.cmbFontSize.Items.AddRange(New Object() {"8", "10", "12", "14"})
         Me.cmbFontSize.Location = New System.Drawing.Point(154, 91)
         Me.cmbFontSize.Name = "cmbFontSize"
         Me.cmbFontSize.Size = New System.Drawing.Size(65, 21)
