@@ -243,8 +243,8 @@ Partial Public Class frmOptions
         ToolTip1.SetToolTip(Me.optChartSpeedCacheAllSignals, TL("Cache data, voteline and systems area in memory."))
         ToolTip1.SetToolTip(Me.optChartSpeedFocusListSignalOnly, TL("Generate FocusList signal only. Voteline is not displayed."))
 
-        ToolTip1.SetToolTip(Me.cmdOK, "Accept the changes.")
-        ToolTip1.SetToolTip(Me.cmdCancel, "Cancel the changes.")
+        ToolTip1.SetToolTip(Me.cmdOK, TL("Accept the changes."))
+        ToolTip1.SetToolTip(Me.cmdCancel, TL("Cancel the changes."))
 
         'Playback
         ToolTip1.SetToolTip(Me.chkPlaySort, TL("Sort in between bars when using playback mode"))
