@@ -196,7 +196,7 @@ Friend Class frmPatternExamples
         Try
             ' Crosshairs are drawn outside a paint event, so a Graphics is created here and
             ' disposed after drawing.
-            moGDI.GraphicsObject = CreateGraphics()
+            moGDI.GraphicsObject = picChart.CreateGraphics()
 
             moChart.UpdateCrossHairs(bRefresh, bRT)
 
@@ -783,6 +783,12 @@ Friend Class frmPatternExamples
 
         If Not (moAnalysis Is Nothing) Then
             goAnalyzeServer.FreeReference(moAnalysis, Nothing)
+            moAnalysis = Nothing
+        End If
+
+        If Not (moData Is Nothing) Then
+            goDataServer.FreeReference(moData, Nothing)
+            moData = Nothing
         End If
 
     End Sub
@@ -864,7 +870,7 @@ Friend Class frmPatternExamples
         If Not (moAnalysis Is Nothing) Then
             goAnalyzeServer.FreeReference(moAnalysis, Nothing)
         End If
-        moAnalysis = goAnalyzeServer.GetReference(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, mnSymbolType, Nothing)
+        moAnalysis = goAnalyzeServer.GetReference(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, Nothing)
 
         StartPCD(moData)
         ' The template is applied to everything except the main graph.
