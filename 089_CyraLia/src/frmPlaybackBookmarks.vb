@@ -167,13 +167,15 @@ Public Class frmPlaybackBookmarks
 			Dim dtDate As Date = dtPickerDate.Value.Date.AddHours(dtPickerTime.Value.Hour).AddMinutes(dtPickerTime.Value.Minute)
 
 			' Any failure in adding or saving, such as a repeat of the Date, Periodicity and
-			' Compression key, is dropped here without a message.
+			' Compression key, is shown in a message and the unsaved row is discarded.
 			Try
 				' Values go in by column position, so their order must match the CREATE TABLE
 				' order: Date, Periodicity, Compression, TimeFrame, Comment.
 				mdtBookmarks.Rows.Add(dtDate, CtlCmbPC1.Periodicity, CtlCmbPC1.Compression, CtlCmbPC1.Description, txtComment.Text.Trim)
 				moConn.Update(mdtBookmarks, "SELECT * FROM PlaybackBookmarks")
 			Catch ex As Exception
+				mdtBookmarks.RejectChanges()
+				MessageBox.Show(Me, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 			End Try
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
