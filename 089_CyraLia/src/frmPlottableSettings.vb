@@ -44,7 +44,7 @@ Public Class frmPlottableSettings
         ' TranslateForm can run before a plottable is assigned, so the title falls back to the
         ' bare prefix.
         If Not moPlottable Is Nothing Then
-            Me.Text = TL("Settings for " & moPlottable.Name)
+            Me.Text = TL("Settings for ") & moPlottable.Name
             If moPlottable.HeatMap Then
                 Me.Text = Me.Text & " Heatmap"
             End If
