@@ -95,9 +95,12 @@ Friend Class frmSeasonalitySettings
         lblColorDownBelow.BackColor = oSeasonality.ColorDownBelow
         'Load Thresholds
         txtThresholdAvg.Text = Format$(oSeasonality.ThresholdAvg * 100, "0.0")
+        Dim sAvgShown As String = txtThresholdAvg.Text
         ' The directional threshold is shown as a whole percent, so 0.05 shows as "5". A finer
-        ' saved fraction is rounded here and saved rounded on OK.
+        ' saved fraction is rounded for display only and kept on OK unless the value is edited;
+        ' the average threshold (one decimal shown) likewise.
         txtThresholdDirectional.Text = Format$(oSeasonality.ThresholdDirectional * 100, "0")
+        Dim sDirectionalShown As String = txtThresholdDirectional.Text
         'load colors picker custom colors
         goGlobals.goIni.LoadColorDialogCustomColors(ColorDialog1)
         'load grid statistics display option
@@ -120,10 +123,15 @@ Friend Class frmSeasonalitySettings
         oSeasonality.ColorDown = lblColorDown.BackColor
         oSeasonality.ColorDownBelow = lblColorDownBelow.BackColor
         'save thresholds
-        Dim sngTest As Single = CSng(txtThresholdAvg.Text)
-        oSeasonality.ThresholdAvg = sngTest / 100
-        sngTest = CSng(txtThresholdDirectional.Text)
-        oSeasonality.ThresholdDirectional = sngTest / 100
+        Dim sngTest As Single
+        If txtThresholdAvg.Text <> sAvgShown Then
+            sngTest = CSng(txtThresholdAvg.Text)
+            oSeasonality.ThresholdAvg = sngTest / 100
+        End If
+        If txtThresholdDirectional.Text <> sDirectionalShown Then
+            sngTest = CSng(txtThresholdDirectional.Text)
+            oSeasonality.ThresholdDirectional = sngTest / 100
+        End If
         'save grid statistics display option
         oSeasonality.ShowStats = chkStats.Checked
         'set date range
