@@ -35,6 +35,10 @@ Partial Public Class frmSymbol
        ''' it for US entries.
        ''' </summary>
        Private mConnSymDB As CADOConnection
+       ''' <summary>
+       ''' The country whose list mConnSymDB has open. Load and Initialize open the US list.
+       ''' </summary>
+       Private msSymDBCountry As String = "US"
 	
 	Private mbOK As Boolean
 	Private mnType As enuSymbolType
@@ -78,6 +82,7 @@ Partial Public Class frmSymbol
            With Me
                .mConnSymDB = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & modAppUtils.AppPath & "\Lists\" & sCountry & "\Symbols32.vtd")
                mConnSymDB.Open()
+               msSymDBCountry = sCountry
                ' An empty name makes InitializeCountry pick the country saved under
                ' General/CountryAddSymbol, or the trade period manager's default. Selecting it
                ' fills the exchanges for that country. FillExchange then replaces that list with
@@ -611,7 +616,7 @@ Partial Public Class frmSymbol
                End If
 
            Next
-           If cmbBaseSymbol.Items.Count < 0 Then cmbBaseSymbol.SelectedIndex = 0
+           If cmbBaseSymbol.SelectedIndex < 0 AndAlso cmbBaseSymbol.Items.Count > 0 Then cmbBaseSymbol.SelectedIndex = 0
        End Sub
 
        '********************************************************************************
@@ -708,7 +713,7 @@ Partial Public Class frmSymbol
                'that are brand new to a list dont try and add to a list file
                'that doesn't exist (i.e. Lists\AR\Symbols32.vtd for an AR case)
 
-               If StrComp(sCountry, "US", CompareMethod.Text) = 0 AndAlso mConnSymDB IsNot Nothing Then
+               If StrComp(sCountry, "US", CompareMethod.Text) = 0 AndAlso mConnSymDB IsNot Nothing AndAlso StrComp(msSymDBCountry, "US", CompareMethod.Text) = 0 Then
                    dbSymbolDB = mConnSymDB
                Else
                    ' The list file must already exist under Lists\<code>; nothing here creates
@@ -718,23 +723,26 @@ Partial Public Class frmSymbol
                    dbSymbolDB.Open(CADOConnection.FormatDSNJET(sFileName))
                End If
 
-               Dim tSymbol As New SymbolList
-               tSymbol.sSymbol = sSymbol
-               tSymbol.sCountry = sCountry
-               tSymbol.sExchange = sExchange
-               tSymbol.nType = nSymbolType
-               tSymbol.sBaseSym = sBaseSymbol
-               tSymbol.sName = sName
-               ' The stored group is the first character of the symbol, for example "MSFT" gives
-               ' "M". An empty symbol makes Substring throw.
-               tSymbol.sGroup = sSymbol.Substring(0, 1)
+               Try
+                   Dim tSymbol As New SymbolList
+                   tSymbol.sSymbol = sSymbol
+                   tSymbol.sCountry = sCountry
+                   tSymbol.sExchange = sExchange
+                   tSymbol.nType = nSymbolType
+                   tSymbol.sBaseSym = sBaseSymbol
+                   tSymbol.sName = sName
+                   ' An empty group falls back to the first character of the symbol, for example
+                   ' "MSFT" gives "M". An empty symbol then makes Substring throw.
+                   tSymbol.sGroup = If(String.IsNullOrEmpty(sGroup), sSymbol.Substring(0, 1), sGroup)
 
-               AddSymbolToListDBADO(dbSymbolDB, tSymbol, GetTableName(nSymbolType, sSymbol), tSymbol.sGroup)
-               ' Only a connection opened in this method is closed here. The shared mConnSymDB
-               ' stays open until the form's Closed handler.
-               If sFileName <> String.Empty Then
-                   dbSymbolDB.Close()
-               End If
+                   AddSymbolToListDBADO(dbSymbolDB, tSymbol, GetTableName(nSymbolType, sSymbol), tSymbol.sGroup)
+               Finally
+                   ' Only a connection opened in this method is closed here. The shared mConnSymDB
+                   ' stays open until the form's Closed handler.
+                   If sFileName <> String.Empty Then
+                       dbSymbolDB.Close()
+                   End If
+               End Try
 
            Catch ex As Exception When FilterNativeException(GetExceptionPointers(), sStackTrace)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStackTrace, False)
