@@ -310,7 +310,7 @@ Partial Public Class frmSymbolList
 		Dim sNativeError As String = String.Empty
 		
 		Try
-			nIndent = otlSource.Indent(otlSource.ListIndex)
+			If otlSource.ListIndex >= 0 Then nIndent = otlSource.Indent(otlSource.ListIndex)
 			' For futures and swaption vol, indent 1 is the group level. The user must pick an
 			' item inside a group, and the add goes through mnuAddFutures rather than straight to
 			' AddDragDropItem.
@@ -412,6 +412,7 @@ Partial Public Class frmSymbolList
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeError, True)
+			goMouse.Done()
 		End Try
 	End Sub
 	
