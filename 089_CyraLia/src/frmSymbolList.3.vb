@@ -84,6 +84,7 @@ Partial Public Class frmSymbolList
             tFuture.sSymbol = sSymbol
             GetFutureInfoFromDBDAO = True
         End If
+        rs.Close()
         ' Runs whether or not a row was found, so the group is never left empty.
         If Len(tFuture.sGroup) = 0 Then
             tFuture.sGroup = TL("Misc Group")
@@ -113,6 +114,7 @@ Partial Public Class frmSymbolList
                 sGroup = Trim(CType(rs.Fields("NVIndustry").Value, String))
                 GetSymbolInfoFromDBDAO = True
             End If
+            rs.Close()
             If Len(sGroup) = 0 Then
                 sGroup = TL("Misc Group")
             End If
@@ -233,7 +235,7 @@ Partial Public Class frmSymbolList
         sGroup = AddSymbolToControl(sOutlineString, False, sGroup, otlSource)
 
         InitListSymbolDB()
-        AddSymbolToListDB(mdbListSymbols, tSymbolList, sTableName, sGroup)
+        If mdbListSymbols IsNot Nothing Then AddSymbolToListDB(mdbListSymbols, tSymbolList, sTableName, sGroup)
 
         FindSymbol(otlSource, tSymbolList.sSymbol, sGroup)
     End Sub
@@ -282,7 +284,7 @@ Partial Public Class frmSymbolList
         AddSymbolToControl(sOutlineString, False, sGroup, otlSource)
 
         InitListSymbolDB()
-        AddSymbolToListDB(mdbListSymbols, tSymbolList, sTableName, sGroup)
+        If mdbListSymbols IsNot Nothing Then AddSymbolToListDB(mdbListSymbols, tSymbolList, sTableName, sGroup)
         ' SortedList.Item throws KeyNotFoundException when the selected list name is not a key.
         ' The tree is then rebuilt from that list file, so the new contract appears under its
         ' group.
@@ -374,10 +376,10 @@ Partial Public Class frmSymbolList
         goGlobals.gdbSymbols.Execute(SQL)
 
         ' The Exchange column receives sDaySession. The expiry goes in as a Jet #...# date literal
-        ' built from the default string form of dFnDay.
+        ' built from dFnDay in month-first invariant form.
         SQL = "INSERT INTO Futures (Symbol, Country, Exchange, Type, Name, NVindustry, TradeSession, Commodity, FutureSubType, Source, Contract, Expires) " & _
                 "Values('" & SQLFixup(tSymbol.tSymbol.sSymbol) & "', '" & SQLFixup(tSymbol.tSymbol.sCountry) & "', '" & SQLFixup(tSymbol.sDaySession) & "', " & tSymbol.tSymbol.nType & ", '" & _
-                SQLFixup(tSymbol.tSymbol.sName) & "', '" & SQLFixup(sGroup) & "', 0, '" & SQLFixup(tSymbol.tSymbol.sBaseSym) & "', " & tSymbol.tSymbol.nType & ", 0, '" & SQLFixup(sContract) & "',  #" & tSymbol.dFnDay & "#)"
+                SQLFixup(tSymbol.tSymbol.sName) & "', '" & SQLFixup(sGroup) & "', 0, '" & SQLFixup(tSymbol.tSymbol.sBaseSym) & "', " & tSymbol.tSymbol.nType & ", 0, '" & SQLFixup(sContract) & "',  #" & tSymbol.dFnDay.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "#)"
         goGlobals.gdbSymbols.Execute(SQL)
 
 
