@@ -213,7 +213,10 @@ Partial Public Class frmSymbolList
 
         OutlinePos = otlSource.ListIndex
 
-        If OutlinePos = -1 Then Exit Function
+        If OutlinePos = -1 Then
+            goMouse.Done()
+            Exit Function
+        End If
         nIndent = otlSource.get_Indent(OutlinePos)
         nParentIndent = nIndent
 
@@ -419,7 +422,7 @@ Partial Public Class frmSymbolList
                     If sMonth.Length = 0 Then Exit Sub
                     nPos = sMonth.IndexOf("/")
                     nMonth = Integer.Parse(sMonth.Substring(0, nPos))
-                    nYear = Integer.Parse(sMonth.Substring(nPos + 1, 2))
+                    nYear = System.Globalization.CultureInfo.CurrentCulture.Calendar.ToFourDigitYear(Integer.Parse(sMonth.Substring(nPos + 1)))
                     dStartDate = New Date(nYear, nMonth, 1)
 
                 Case eContractType.ctNextYear
@@ -457,6 +460,7 @@ Partial Public Class frmSymbolList
         Dim sCompany As String
         Dim sBaseSymbol As String
         Dim bOK As Boolean
+        Dim sSymbol As String
 
         Dim nIndent, nIndexPos, nParentIndent As Short
 
@@ -467,7 +471,11 @@ Partial Public Class frmSymbolList
         nOldStartDate = dContract
         Do
 
-            bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType)
+            sSymbol = moOutline.get_List(nIndexPos)
+            If nIndent = 2 Then
+                sSymbol = sSymbol.Substring(0, sSymbol.IndexOf(vbTab)).Trim
+            End If
+            bOK = GetCommodityFromDB(sSymbol, tCommodity, mnDisplayType, False)
 
             If bOK Then
                 With tCommodity
@@ -503,7 +511,14 @@ Partial Public Class frmSymbolList
                             oForm = New frmForexContract
                             ' Cancelling the forex dialog stops the whole add, including any rows
                             ' not yet processed.
-                            If Not oForm.GetContract(.tSymbol.sSymbol, sGroupName) Then Exit Sub
+                            If Not oForm.GetContract(.tSymbol.sSymbol, sGroupName) Then
+                                ' With no row added yet there is nothing to show.
+                                If sCompany Is Nothing Then
+                                    goMouse.Done()
+                                    Exit Sub
+                                End If
+                                Exit Do
+                            End If
                         Case Else
                             sGroupName = .tSymbol.sSymbol
                     End Select
@@ -537,9 +552,9 @@ Partial Public Class frmSymbolList
 
                     End If
 
-                    ' After the first successful insert bDBSuccess stays True, so AndAlso skips
-                    ' AddSymbolToDBDAO for every later row in the walk.
-                    If Not bDBSuccess AndAlso Not AddSymbolToDBDAO(goGlobals.gdbProfile, "FocusListEdit", sGroupName, .tSymbol.sCountry, .sDaySession, nSymbolType, .tSymbol.sName, .tSymbol.sSymbol, sCompany, .tSymbol.nTradeSession, msDataSource, msDataPath) Then
+                    ' Every row in the walk is written; after the first successful insert
+                    ' bDBSuccess stays True.
+                    If Not AddSymbolToDBDAO(goGlobals.gdbProfile, "FocusListEdit", sGroupName, .tSymbol.sCountry, .sDaySession, nSymbolType, .tSymbol.sName, .tSymbol.sSymbol, sCompany, .tSymbol.nTradeSession, msDataSource, msDataPath) AndAlso Not bDBSuccess Then
                         bDBSuccess = False
                     Else
                         bDBSuccess = True
@@ -619,8 +634,8 @@ Partial Public Class frmSymbolList
             sMonthString = Mid("FGHJKMNQUVXZ", nMonth, 1)
 
 MonthFound:
-            ' The day of dContract is kept; only the month and year move.
-            dContract = DateSerial(nYear, nMonth, nDay)
+            ' The day of dContract is kept, capped at the month's last day; only the month and year move.
+            dContract = DateSerial(nYear, nMonth, Math.Min(nDay, Date.DaysInMonth(nYear, nMonth)))
             sContract = Format(dContract, "short date")
             ' Contract text is month and two-digit year, so June 2024 gives "6/24".
             sContract = CStr(nMonth) & "/" & Strings.Right(CStr(nYear), 2)
