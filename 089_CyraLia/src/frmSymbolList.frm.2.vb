@@ -209,6 +209,7 @@ Partial Public Class frmSymbolList
                         ' cmdSave_Click runs its own limit checks and then calls Close again from
                         ' inside this Closing handler.
                         cmdSave_Click(cmdSave, New System.EventArgs())
+                        If mbDirty Then bCancel = True
 
                     Case MsgBoxResult.Cancel
                         bCancel = True
