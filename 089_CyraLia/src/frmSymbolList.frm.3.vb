@@ -339,6 +339,7 @@ Partial Public Class frmSymbolList
                 End If
 
             Else
+                If mdbListSymbols IsNot Nothing AndAlso mdbListSymbols IsNot goGlobals.gdbSymbols Then mdbListSymbols.Close()
                 mdbListSymbols = goDBEngine.OpenDatabase(sFullFileName)
                 Dim sQuery As String = "SELECT * FROM Lists ORDER By DisplayName"
                 oRS = mdbListSymbols.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
@@ -465,11 +466,15 @@ Partial Public Class frmSymbolList
             oQuery = odb.CreateQueryDef("", sQuery)
             oQuery.Parameters("pDisplayName").Value = sList
             oRS = oQuery.OpenRecordset(dao.RecordsetTypeEnum.dbOpenDynaset)
+            Dim sTableName As String
             If Not oRS.EOF Then
-                Return CStr(oRS.Fields("TableName").Value)
+                sTableName = CStr(oRS.Fields("TableName").Value)
             Else
-                Return ""
+                sTableName = ""
             End If
+            oRS.Close()
+            odb.Close()
+            Return sTableName
         End If
     End Function
 
@@ -491,6 +496,8 @@ Partial Public Class frmSymbolList
         Dim nSymbolType As enuSymbolType
         Dim oDB As dao.Database
         Dim sNativeInfo As String = String.Empty
+
+        goMouse.Busy()
 
         Try
             If oOutline Is otlSource Then
@@ -514,8 +521,6 @@ Partial Public Class frmSymbolList
                 nSymbolType = GetSymbolTypeFromDisplayName(True)
             End If
 
-            goMouse.Busy()
-
             If StrComp(msProfilePath, sPath, vbTextCompare) = 0 Then
                 oDB = goGlobals.gdbProfile
             Else
@@ -525,6 +530,7 @@ Partial Public Class frmSymbolList
             If nSymbolType = CType(-1, enuSymbolType) Then 'symbol
                 sQuery = "SELECT NVIndustry as NumGroups FROM [" & sTable & "] group by NVIndustry"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
+                If Not oRs.EOF Then oRs.MoveLast()
                 lNumNVIndustries = oRs.RecordCount
                 oRs.Close()
                 sQuery = "SELECT * FROM [" & sTable & "] ORDER BY NVIndustry ASC, Symbol ASC, Exchange ASC"
@@ -538,6 +544,7 @@ Partial Public Class frmSymbolList
                 End If
                 sQuery = sQuery & " group by ComGroup"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
+                If Not oRs.EOF Then oRs.MoveLast()
                 lNumNVIndustries = oRs.RecordCount
                 oRs.Close()
                 sQuery = "SELECT Commodity As Symbol, ComGroup As NVIndustry, * FROM [" & sTable & "] WHERE CommoditySubType = " & CInt(nSymbolType)
@@ -546,8 +553,9 @@ Partial Public Class frmSymbolList
                 End If
                 sQuery = sQuery & "  ORDER BY ComGroup ASC, Commodity ASC, Exchange ASC"
             ElseIf nSymbolType = CType(12, enuSymbolType) Then
-                sQuery = "SELECT LEFT(commodity,3)FROM COMMODITIES WHERE commoditysubtype=12 GROUP BY LEFT(commodity,3)"
+                sQuery = "SELECT LEFT(Commodity,3) FROM [" & sTable & "] WHERE CommoditySubType = " & CInt(nSymbolType) & " GROUP BY LEFT(Commodity,3)"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
+                If Not oRs.EOF Then oRs.MoveLast()
                 lNumNVIndustries = oRs.RecordCount
                 oRs.Close()
 
@@ -557,13 +565,19 @@ Partial Public Class frmSymbolList
             ElseIf nSymbolType = CType(11, enuSymbolType) OrElse nSymbolType = CType(6, enuSymbolType) Then
                 sQuery = "SELECT NVIndustry as NumGroups FROM [" & sTable & "] WHERE FutureSubType=" & CInt(nSymbolType) & "  group by NVIndustry"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
+                If Not oRs.EOF Then oRs.MoveLast()
                 lNumNVIndustries = oRs.RecordCount
                 oRs.Close()
                 sQuery = "SELECT * FROM [" & sTable & "] WHERE FutureSubType=" & CInt(nSymbolType) & "  ORDER BY NVIndustry ASC, symbol ASC, Exchange ASC"
 
             End If
 
+            oRs = Nothing
             oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
+            If Not oRs.EOF Then
+                oRs.MoveLast()
+                oRs.MoveFirst()
+            End If
             lNumRecords = oRs.RecordCount
 
             ' The outline is cleared only after the queries have opened, so it is emptied just
@@ -637,6 +651,7 @@ Partial Public Class frmSymbolList
                 oRs.MoveNext()
             Loop
             oRs.Close()
+            oRs = Nothing
 
             'List open
             If lNumNVIndustries = 1 AndAlso lNumSymbols < 1000 AndAlso Not bIsOneGroup Then
@@ -651,16 +666,18 @@ Partial Public Class frmSymbolList
 
             ' The profile database is shared through goGlobals.gdbProfile and must stay open. Only
             ' a database opened here is closed.
-            If msProfilePath <> sPath Then
+            If StrComp(msProfilePath, sPath, vbTextCompare) <> 0 Then
                 oDB.Close()
             End If
 
             oDB = Nothing
 
-            goMouse.Done()
-
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oRs IsNot Nothing Then oRs.Close()
+            If oDB IsNot Nothing AndAlso StrComp(msProfilePath, sPath, vbTextCompare) <> 0 Then oDB.Close()
+            goMouse.Done()
         End Try
 
     End Sub
