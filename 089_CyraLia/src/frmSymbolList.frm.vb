@@ -23,10 +23,10 @@ Partial Public Class frmSymbolList
             End If
         End If
         MyBase.Dispose(Disposing)
-        ' The exchange connection is closed here whether Disposing is True or False, after the
+        ' The exchange connection is closed here only when Disposing is True, after the
         ' base form and its components are disposed. It is closed only when its State is Open, so
         ' a connection that never opened or is already closed is left alone.
-        If Not (mConnExchange Is Nothing) Then
+        If Disposing AndAlso Not (mConnExchange Is Nothing) Then
             If mConnExchange.State = ConnectionState.Open Then
                 mConnExchange.Close()
             End If
