@@ -320,10 +320,12 @@ Partial Public Class frmSymbolList
 			'Open the database
 			dDB = goDBEngine.OpenDatabase(sFile)
 			
-			'Get symbol information
-			GetSymbolInfo = GetSymbolInfoFromDBDAO(dDB, sTable, sSymbol, sCountry, sExchange, nType, sName, sBaseSymbol, sGroup, nTradeSession)
-			
-			dDB.Close()
+			Try
+				'Get symbol information
+				GetSymbolInfo = GetSymbolInfoFromDBDAO(dDB, sTable, sSymbol, sCountry, sExchange, nType, sName, sBaseSymbol, sGroup, nTradeSession)
+			Finally
+				dDB.Close()
+			End Try
 			
 		End If
 		
@@ -606,12 +608,12 @@ Partial Public Class frmSymbolList
 		
 		bRecycleBin = False
 		
-		' Coordinates are relative to the form. otlSource sits inside fraSymbolDB, so its left
-		' edge is offset by the frame's Left. Returns Nothing for the recycle bin or any other
+		' Coordinates are relative to the form. otlSource sits inside fraSymbolDB, so its
+		' edges are offset by the frame's Left and Top. Returns Nothing for the recycle bin or any other
 		' spot; the profile list is tested first.
 		If (fX >= otlProfile.Left) And (fX <= otlProfile.Left + otlProfile.Width) And (fY >= otlProfile.Top) And (fY <= otlProfile.Top + otlProfile.Height) Then
 			ConvertMouseToControl = otlProfile
-		ElseIf (fX >= otlSource.Left + fraSymbolDB.Left) And (fX <= otlSource.Left + fraSymbolDB.Left + otlSource.Width) And (fY >= otlSource.Top) And (fY <= otlSource.Top + otlSource.Height) Then 
+		ElseIf (fX >= otlSource.Left + fraSymbolDB.Left) And (fX <= otlSource.Left + fraSymbolDB.Left + otlSource.Width) And (fY >= otlSource.Top + fraSymbolDB.Top) And (fY <= otlSource.Top + fraSymbolDB.Top + otlSource.Height) Then 
 			ConvertMouseToControl = otlSource
 		ElseIf (fX >= picRecycleBin.Left) And (fX <= picRecycleBin.Left + picRecycleBin.Width) And (fY >= picRecycleBin.Top) And (fY <= picRecycleBin.Top + picRecycleBin.Height) Then 
 			bRecycleBin = True
