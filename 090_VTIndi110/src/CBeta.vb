@@ -316,7 +316,7 @@ Public NotInheritable Class CBeta
          If (oDP.Date(nRec) >= dateStart) And (oDP.Date(nRec) <= dateEnd) Then
 
             nSymbolRec = oReferenceSymbol.FindRecordByDate(oDP.Date(nRec))
-            ' If the reference has no bar on this date, the element stays at 0 from the ReDim.
+            ' With no reference bar on this date, FindRecordByDate gives the latest earlier one.
             If nSymbolRec >= 0 Then
                afReferenceClose(nRec) = oReferenceSymbol.Close(nSymbolRec)
             End If
