@@ -238,7 +238,15 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim lWeekRec As Integer
 
             oCOT = oDP.COTCmdtyData
-            ' Both early exits leave the results and counts from any earlier run untouched.
+            ' Results and counts from any earlier run are cleared, so both early exits leave none.
+            mnRecs = 0
+            mnWeekRecs = 0
+            mafNetLongCommercial = Nothing
+            mafNetLongNonCommercial = Nothing
+            mafNetLongUnreportable = Nothing
+            mafMin = Nothing
+            mafMax = Nothing
+            manWeekDPRecs = Nothing
             If oCOT Is Nothing Then
                 Exit Sub
             End If
@@ -276,16 +284,16 @@ Public NotInheritable Class CCalc_DPCOTData
                 ' Walks the report cursor forward until it finds the report whose week holds this
                 ' bar. lRec is not reset between bars, so both the bar dates and the report dates
                 ' must be in ascending order. Each report is passed over once in the whole run,
-                ' which keeps the pass linear in bars plus reports. The bound stops one short of
-                ' the last report so that lRec + 1 on the next line is always a valid index.
-                Do While (lRec < oCOT.NumRecs - 1) And (bUpdated = False)
+                ' which keeps the pass linear in bars plus reports. A bar dated before the
+                ' current report is left unmatched without moving the cursor.
+                Do While (lRec < oCOT.NumRecs) And (bUpdated = False)
                     ' A bar belongs to report lRec when its date is on or after that report's date
                     ' and before the next report's date. .Date drops the time of day, so a bar
-                    ' stamped later on the report day still matches. VB's And evaluates both
-                    ' sides, and only the loop bound keeps lRec + 1 in range here. Because the
-                    ' test needs a following report, bars on or after the last report's date never
-                    ' match.
-                    If adtDates(lIndex).Date >= oCOT.Date(lRec).Date And adtDates(lIndex).Date < (oCOT.Date(lRec + 1)).Date Then
+                    ' stamped later on the report day still matches. OrElse keeps lRec + 1 in
+                    ' range. Bars on or after the last report's date belong to the last report.
+                    If adtDates(lIndex).Date < oCOT.Date(lRec).Date Then
+                        Exit Do
+                    ElseIf lRec = oCOT.NumRecs - 1 OrElse adtDates(lIndex).Date < (oCOT.Date(lRec + 1)).Date Then
                         ' Net long is long minus short, so a group that is net short gives a
                         ' negative value. For example, commercial 120 long and 150 short gives
                         ' -30. Non-commercial 80 and 20 gives 60, and non-reportable 10 and 15
