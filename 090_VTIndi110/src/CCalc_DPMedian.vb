@@ -498,7 +498,7 @@ Public NotInheritable Class CCalc_DPMedian
                 ' The count passed is the number of records from the adjusted start to the end.
                 ' For example, 500 records from start 87 gives 413. The moving average runs only
                 ' after the median price step succeeds, because it reads the median array.
-                If oLib.indMedianPrice(nStartRec, .NumRec - nStartRec, .ArrOpen, .ArrClose, mafMedian) Then
+                If oLib.indMedianPrice(nStartRec, .NumRec - nStartRec, .ArrHigh, .ArrLow, mafMedian) Then
                     ' Calculate the Simple Moving Avg over the median price data
                     fOK = oLib.indSimpleMovAvg(nStartRec, .NumRec - nStartRec, mafMedian, mnNumPeriods, mafMAMedian)
                 Else
