@@ -528,6 +528,7 @@ Public NotInheritable Class CCalc_DPTrendLines
             ' the valley array must already cover NumRec records, because both passes index it at
             ' every record.
             If (anPP.Length() < oDP.NumRec) Then ReDim Preserve anPP(0 To oDP.NumRec - 1)
+            mlNumRec = oDP.NumRec
             ' Upper pass first, then lower. Each pass stores its own side only when it completes.
             CDCalcTrendLine(oDP, anPP, anpV, 1)
             CDCalcTrendLine(oDP, anPP, anpV, -1)
@@ -886,7 +887,7 @@ Public NotInheritable Class CCalc_DPTrendLines
         Else
             lSP = tHullLine.nSP
 
-            anS = tHullLine.anStack.Clone()
+            anS = tHullLine.anStack
 
             If nType > 0 Then
                 nType = 1
