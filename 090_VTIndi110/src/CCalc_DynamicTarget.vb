@@ -248,6 +248,9 @@ Public NotInheritable Class CCalc_DynamicTarget
                     Case 4
                         '- "Short Target", Default = 0
                         ParameterValueDefault = 0
+                    Case 5
+                        '- "Target Percentage", Default = 100
+                        ParameterValueDefault = 100
                     Case Else
                         ' Default for unknown parameters
                         Throw New ArgumentException("Invalid Parameter Index!")
