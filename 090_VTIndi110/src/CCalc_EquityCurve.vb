@@ -420,6 +420,7 @@ Public NotInheritable Class CCalc_EquityCurve : Inherits CCalculationsBase : _
                 Else
                     madDateRange = CopyArray(adData)
                 End If
+                mnNumRec = madDateRange.Length
             Case Else
                 Err.Raise(&H80004001)
             End Select
@@ -613,6 +614,7 @@ Public NotInheritable Class CCalc_EquityCurve : Inherits CCalculationsBase : _
                 Else
                     mafEquity = CopyArray(afData)
                 End If
+                mnNumRec = mafEquity.Length
             Case 2
                 If afData Is Nothing Then
                     ReDim mafPercentInvested(-1)
