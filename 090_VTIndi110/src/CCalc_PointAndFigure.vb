@@ -573,7 +573,7 @@ Public NotInheritable Class CCalc_PointAndFigure
          ' This only moves the start forward. With 500 records, nStartRec 0 and 100 bars to run,
          ' the calculation starts at record 400. A value of 0 or less runs every bar.
          If nNumRec - nStartRec > mnNumBarsToRun Then
-            nStartRec = nNumRec - mnNumBarsToRun
+            nStartRec = nNumRec - Math.Max(mnNumBarsToRun, 2)
          End If
       End If
 
@@ -626,6 +626,7 @@ Public NotInheritable Class CCalc_PointAndFigure
       If (nStartRec > 0) And (mnNumBoxes > 0) Then
          'Start in the middle of existing data.
          'Start looking at the box at the previous priceindex (there's always one)
+         nStartRec = nStartRec - 1
          nBoxIndex = DataIndexToBoxIndex(nStartRec, -1, mnNumBoxes - 1)
          ' No stored box covers nStartRec, so nothing is recalculated and the previous columns and
          ' boxes stay as they were.
@@ -658,7 +659,7 @@ Public NotInheritable Class CCalc_PointAndFigure
          matColumns(0).anBox(0) = nBoxPrice
          matColumns(0).anBox(1) = nBoxPrice
          matColumns(0).anBox(CInt(enuColDirection)) = nBoxPrice
-         matColumns(0).nPriceIndex = 0
+         matColumns(0).nPriceIndex = nStartRec
          nCurBox = nBoxPrice
          ' nBoxIndex is still 0 here.
          matColumns(0).nFirstBoxIndex = nBoxIndex
