@@ -588,6 +588,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 ' back into the index of the first bar on or after that date.
                 lTempStartIndex = Array.BinarySearch(adDate, New Date(lYear, 1, 1))
                 If (lTempStartIndex < 0) Then lTempStartIndex = Not lTempStartIndex
+                If (adDate(lTempStartIndex).Year <> lYear) Then Continue For
                 ' Searching for the last second of 31 December keeps the intraday bars of that
                 ' day. On a miss, the complement minus one gives the last bar before that moment,
                 ' so the range ends inside the same year. The year is taken from the bar actually
@@ -647,6 +648,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
             For lYear = nStartYear To nEndYear
                 lTempStartIndex = Array.BinarySearch(adDate, New Date(lYear, 1, 1))
                 If (lTempStartIndex < 0) Then lTempStartIndex = Not lTempStartIndex
+                If (adDate(lTempStartIndex).Year <> lYear) Then Continue For
                 lTempEndIndex = Array.BinarySearch(adDate, New Date(adDate(lTempStartIndex).Year, 12, 31, 23, 59, 59))
                 If (lTempEndIndex < 0) Then lTempEndIndex = (Not lTempEndIndex) - 1
                 If (lTempEndIndex >= oDP.NumRec) Then lTempEndIndex = oDP.NumRec - 1
@@ -660,7 +662,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             ' The typical-year profile has one entry per slot, as many as the longest year has
             ' bars, and starts again from 1 so it shows growth within a single year only.
-            ReDim mafSeasonalityYear(afDataIn.Length - 1)
+            ReDim mafSeasonalityYear(lYearlyNumRecs - 1)
             fResult = 1
             For lRec = 0 To mafSeasonalityYear.Length - 1
                 fResult = fResult * afDataIn(lRec)
