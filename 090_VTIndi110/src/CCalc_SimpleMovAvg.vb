@@ -502,6 +502,7 @@ Public NotInheritable Class CCalc_SimpleMovAvg
       ' The record count is measured from the adjusted start. Example: NumRec = 500 with a start
       ' of 87 passes a count of 413.
       oMT.indSimpleMovAvg(nStartRec, oDP.NumRec - nStartRec, afData, mnNumPeriods, mafMovAvg)
+      mlNumRec = CInt(oDP.NumRec)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
