@@ -98,8 +98,9 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
 
         Try
 
-            ' Fewer bars than the lookback gives no result, so nothing is drawn or filtered.
-            If oDP.NumRec < Periods Then Return False
+            ' Fewer bars than the lookback, or a negative lookback, gives no result, so nothing is
+            ' drawn or filtered.
+            If oDP.NumRec < Periods Or Periods < 0 Then Return False
 
             Dim fFullScale As Single = GetFullScale(oDP.Period)
 
@@ -156,12 +157,17 @@ Public Class CIndRelativeMomentum : Inherits CIndicatorBase
                 ' Bars 0 to 19 stay 0. With 20 bars or fewer, every value is 0 and the result is
                 ' still True.
                 For c As Integer = 20 To oDP.NumRec - 1
-                    fAtoC5 = (((afPrices(c) / afPrices(c - 5)) - (afSymPrices(c) / afSymPrices(c - 5))) / 2.24)
-                    fAOtoC10 = (((afPrices(c) / afPrices(c - 10)) - (afSymPrices(c) / afSymPrices(c - 10))) / 3.16)
-                    fA020 = (((afPrices(c) / afPrices(c - 20)) - (afSymPrices(c) / afSymPrices(c - 20))) / 4.47)
-                    ' Dividing by GetFullScale (10 for daily) keeps the plotted range comparable
-                    ' across periodicities.
-                    afValues(c) = 100 * (fAtoC5 + fAOtoC10 + fA020) / fFullScale
+                    If (afPrices(c - 5) > 0) And (afPrices(c - 10) > 0) And (afPrices(c - 20) > 0) And _
+                            (afSymPrices(c - 5) > 0) And (afSymPrices(c - 10) > 0) And (afSymPrices(c - 20) > 0) Then
+                        fAtoC5 = (((afPrices(c) / afPrices(c - 5)) - (afSymPrices(c) / afSymPrices(c - 5))) / 2.24)
+                        fAOtoC10 = (((afPrices(c) / afPrices(c - 10)) - (afSymPrices(c) / afSymPrices(c - 10))) / 3.16)
+                        fA020 = (((afPrices(c) / afPrices(c - 20)) - (afSymPrices(c) / afSymPrices(c - 20))) / 4.47)
+                        ' Dividing by GetFullScale (10 for daily) keeps the plotted range comparable
+                        ' across periodicities.
+                        afValues(c) = 100 * (fAtoC5 + fAOtoC10 + fA020) / fFullScale
+                    Else
+                        afValues(c) = 0
+                    End If
                 Next
             Else
                 If Not afPrices Is Nothing AndAlso afPrices.Length > 0 AndAlso _
