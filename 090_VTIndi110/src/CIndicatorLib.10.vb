@@ -81,7 +81,7 @@ Partial Public Class CIndicatorLib
             nEndCycleIndex = Array.BinarySearch(arrDates, dEndCycle)
             ' BinarySearch returns the bitwise complement of the insertion point when the date is
             ' absent, so the index is recovered with Not before use.
-            If nEndCycleIndex < 0 Then nEndCycleIndex = Not nEndCycleIndex - 1
+            If nEndCycleIndex < 0 Then nEndCycleIndex = (Not nEndCycleIndex) - 1
 
             ' Keeps the end index inside the series whatever the search produced.
             If nEndCycleIndex >= oDP.NumRec Then nEndCycleIndex = oDP.NumRec - 1
@@ -135,7 +135,7 @@ Partial Public Class CIndicatorLib
             ' SortedList.Add throws ArgumentException if the same cycle start date is added twice.
             colSeasonality.Add(dStartCycle, arrSeasonality)
 
-            If arrDates(nCycleIndex) >= dEnd Then
+            If dEndCycle >= dEnd Then
                 Exit For
             Else
                 nCycleIndex = nEndCycleIndex + 1
@@ -201,6 +201,7 @@ Partial Public Class CIndicatorLib
             Dim afReferenceSeasonality() As Single
             Dim bSuccess As Boolean = SeasonalityPerDay2(oDP, nRecStart, nRecEnd, afSeasonalityPerDay) AndAlso _
                                       SeasonalityPerDay2(oDPReference, nRecStart, nRecEnd, afReferenceSeasonality)
+            If Not bSuccess Then Return False
 
             ' Min keeps the subtraction inside the shorter array.
             For i As Integer = 0 To Min(afSeasonalityPerDay.Length, afReferenceSeasonality.Length) - 1
