@@ -86,13 +86,13 @@ Partial Public Class CIndicatorLib
 
             indRaiseToPower = False
 
-            ' A negative base with a positive fractional power, such as (-8) ^ 0.5, has no real
+            ' A negative base with a fractional power, such as (-8) ^ 0.5, has no real
             ' result, so it gets FLT_FLOOR. By contrast, (-8) ^ 2 gives 64. A NaN input makes
             ' Math.Sign throw.
             For nBar = nStartBar To nEndBar
                 '@ This fix will not occur in Excel.  In Excel num using a neg # to a power that's not an integer returns a #NUM! error.
 
-                If (System.Math.Sign(afData(nBar)) = -1) And (dblPow Mod 1# > 0) Then
+                If (System.Math.Sign(afData(nBar)) = -1) And (dblPow Mod 1# <> 0) Then
                     afResult(nBar) = FLT_FLOOR
                 Else
                     afResult(nBar) = CSng(afData(nBar) ^ dblPow)
@@ -123,7 +123,7 @@ Partial Public Class CIndicatorLib
 
             indRoundTheArray = False
 
-            For nBar = LBound(afData) To UBound(afData)
+            For nBar = nStartBar To nEndBar
                 afRound(nBar) = CSng(System.Math.Round(CDbl(afData(nBar))))
             Next nBar
             indRoundTheArray = True
