@@ -521,7 +521,7 @@ NoError1:
             ' profile must be built first.
             If Not CalculateMarketProfile(oDP, nStartRec, nEndRec, _
                   afTPOPriceScale, fPointOfControl, afTPOCount, nPOCIndex, nTPOSum) Then
-                Return True
+                Return False
             End If
 
             CalculateValueArea(afTPOPriceScale, afTPOCount, nPOCIndex, nTPOSum, _
