@@ -258,7 +258,7 @@ Partial Public Class CIndicatorLib
                 If Not afReferenceArray(nCurrentIndex) = 0 Then
                     'There is no divide by zero.
                     afOutputArray(nCurrentIndex) = _
-                            (afReferenceArray(nCurrentIndex) - FindNextMove(afReferenceArray, nCurrentIndex)) / afReferenceArray(nCurrentIndex)
+                            (afReferenceArray(nCurrentIndex) - afReferenceArray(FindPreviousMoveIndex(afReferenceArray, nCurrentIndex))) / afReferenceArray(nCurrentIndex)
                 Else
                     ' A zero reference value marks the slot as holding no value instead of
                     ' dividing.
