@@ -293,7 +293,7 @@ ErrExit:
                 ' A zero sum means no price change over the window. The ratio is set to 0 so that
                 ' only the slow constant applies and the division by zero is avoided.
                 If (afMASum(nIndex) <> 0) Then
-                    fEfficiencyRatio = (afPrice(nIndex) - afPrice(nIndex - nEffPeriods)) / afMASum(nIndex)
+                    fEfficiencyRatio = Math.Abs(afPrice(nIndex) - afPrice(nIndex - nEffPeriods)) / afMASum(nIndex)
                 Else
                     If (nIndex > 0) Then
                         fEfficiencyRatio = 0
