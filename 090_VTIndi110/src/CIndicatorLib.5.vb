@@ -779,7 +779,7 @@ EarlyExit:
             End If
 
             '-- find the differences
-            For lIndex = 0 To lNumRec - 1
+            For lIndex = lStartRec To lStartRec + lNumRec - 1
                 fDiff = afUpperlevel(lIndex) - afLowerLevel(lIndex)
                 '-- calculate retracements
                 afThreeEights(lIndex) = afLowerLevel(lIndex) + 0.375 * fDiff
