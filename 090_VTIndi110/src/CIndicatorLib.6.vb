@@ -411,14 +411,14 @@ Partial Public Class CIndicatorLib
             eMovAvg = indLinearRegressionCurve(nStartRec, nNumRec, afData, nPeriods, afIndicator)
             If eMovAvg = False Then Exit Function
 
-            ' The fast EMA starts at record nMAPeriods1 and runs nNumRec - nMAPeriods1 records,
-            ' whatever nStartRec is. Example: 100 records and period 9 cover records 9 to 99.
-            lMaxPeriod = nNumRec - nMAPeriods1
+            ' The fast EMA starts at record nMAPeriods1 and runs to record nStartRec + nNumRec - 1.
+            ' Example: start 0, 100 records and period 9 cover records 9 to 99.
+            lMaxPeriod = nStartRec + nNumRec - nMAPeriods1
             eMovAvg = indExpMovAvg(nMAPeriods1, lMaxPeriod, afIndicator, nMAPeriods1, afFastMovAvg)
             If eMovAvg = False Then Exit Function
-            lMaxPeriod = nNumRec - nMAPeriods2
+            lMaxPeriod = nStartRec + nNumRec - Math.Max(nMAPeriods1, nMAPeriods2)
             ' The slow series is an EMA of the fast EMA, not of the curve.
-            eMovAvg = indExpMovAvg(nMAPeriods2, lMaxPeriod, afFastMovAvg, nMAPeriods2, afSlowMovAvg)
+            eMovAvg = indExpMovAvg(Math.Max(nMAPeriods1, nMAPeriods2), lMaxPeriod, afFastMovAvg, nMAPeriods2, afSlowMovAvg)
             If eMovAvg = False Then Exit Function
 
 
@@ -482,7 +482,7 @@ Partial Public Class CIndicatorLib
             ReDim afMACD(lFinalRec)
             ReDim afSignalValues(lFinalRec)
 
-            indMACD(lStartRec, lNumRec, afClose, lPeriod1, lPeriod2, afMACD)
+            If Not indMACD(lStartRec, lNumRec, afClose, lPeriod1, lPeriod2, afMACD) Then Exit Function
 
             ' The signal line is an EMA of the MACD line. Example: MACD 1.2 and signal 0.9 give a
             ' bar of 0.3.
@@ -520,8 +520,8 @@ Partial Public Class CIndicatorLib
         Dim lLoopCount As Integer
 
         Try
-            ' The EMA always starts at record 0 and runs nNumRec records, regardless of nStartRec.
-            eMovAvg = indExpMovAvg(0, nNumRec, afClose, nPeriod, afMovAvgValues)
+            ' The EMA always starts at record 0 and runs through record nStartRec + nNumRec - 1.
+            eMovAvg = indExpMovAvg(0, nStartRec + nNumRec, afClose, nPeriod, afMovAvgValues)
             ' The period checks come after the EMA call. When they fail, the call returns False.
             If (afMovAvgValues Is Nothing) Or (nPeriod < 2) Or (nLookBack < 2) Then Return False
             ReDim afMAXOverCountValues(nStartRec + nNumRec - 1)
