@@ -933,7 +933,7 @@ EarlyExit:
             If Not bSuccess Then GoTo EarlyExit
 
             'Redefine SMA values to FLT_FLOOR
-            For lCurrentRec = lStartRec To lPeriods
+            For lCurrentRec = lStartRec To Min(lStartRec + lPeriods, lEndRec)
                 If afTMA(lCurrentRec) <= 0 Then afTMA(lCurrentRec) = FLT_FLOOR
             Next
 
