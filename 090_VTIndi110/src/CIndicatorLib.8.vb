@@ -247,7 +247,7 @@ Partial Public Class CIndicatorLib
             For nRec = nStartRec + nPeriods To nLastRec
                 ' Calculate VHF
                 ' VHF = (HH - LL) / sum (Abs(Close - Close])
-                If (afMaxMinDiff(nRec) <> 0) Then
+                If (anDiff(nRec) <> 0) Then
                     ' A highest close of 12, a lowest close of 10 and a change sum of 4 give 0.5.
                     afVHF(nRec) = (afHHLine(nRec) - afLLLine(nRec)) / anDiff(nRec)
                 Else
@@ -382,8 +382,8 @@ Partial Public Class CIndicatorLib
             Dim bOK As Boolean
             Dim i As Integer
 
-            ' The start record may not exceed the record count.
-            If (lNumRec <= 0) Or (lStartRec > lNumRec) Then
+            ' A request with no records is rejected.
+            If (lNumRec <= 0) Then
                 Exit Function
             End If
 
@@ -592,9 +592,13 @@ Partial Public Class CIndicatorLib
                     ' nDiff never exceeds lPeriods - 1, so from this record on nRec - nDiff stays
                     ' at or above zero.
                     If (nRec >= lPeriods - 1) Then
-                        ' The previous term is read from afEMA at nRec - 1, so each output depends
-                        ' on the EMA series and not on earlier ZEMA outputs.
-                        afZEMA(nRec) = k * (2 * afPrice(nRec) - afPrice(nRec - nDiff)) + (1 - k) * afEMA(nRec - 1)
+                        ' The previous term is the prior ZEMA output. The first computed record
+                        ' has none, so it is seeded from afEMA at nRec - 1.
+                        If (nRec - 1 >= nStart) And (nRec - 1 >= lPeriods - 1) Then
+                            afZEMA(nRec) = k * (2 * afPrice(nRec) - afPrice(nRec - nDiff)) + (1 - k) * afZEMA(nRec - 1)
+                        Else
+                            afZEMA(nRec) = k * (2 * afPrice(nRec) - afPrice(nRec - nDiff)) + (1 - k) * afEMA(nRec - 1)
+                        End If
                     End If
                 Next
 
@@ -761,34 +765,33 @@ Partial Public Class CIndicatorLib
             End If
 
             For nRec = nStartRec To nStartRec + nNumRec - 1
-                ' A bar with no range gets FLT_FLOOR and adds nothing to either sum.
-                If (afHigh(nRec) - afLow(nRec) = 0) Then
-                    afChaikinMoney(nRec) = FLT_FLOOR
-                Else
+                ' A bar with no range gets FLT_FLOOR and a multiplier of 0, but its volume still
+                ' enters and later leaves the window like any other bar.
+                If (afHigh(nRec) - afLow(nRec) <> 0) Then
                     ' The multiplier ((C - L) - (H - C)) / (H - L) lies between -1 and 1. With
                     ' high 12, low 10 and close 11.5 it is 0.5, so a volume of 1000 gives 500.
                     afAdx(nRec) = afVol(nRec) * (((afClose(nRec) - afLow(nRec)) - (afHigh(nRec) - afClose(nRec))) / (afHigh(nRec) - afLow(nRec)))
-                    fMoneyFlowVolSum += afAdx(nRec)
-                    fVolSum += afVol(nRec)
+                End If
+                fMoneyFlowVolSum += afAdx(nRec)
+                fVolSum += afVol(nRec)
 
-                    If (nRec >= nStartRec + nPeriods - 1) Then
-                        afSum(nRec) = fMoneyFlowVolSum
-                        afV(nRec) = fVolSum
-                        ' Zero volume over the window gives FLT_FLOOR instead of a division.
-                        If (afV(nRec) = 0) Then
-                            afChaikinMoney(nRec) = FLT_FLOOR
-                        Else
-                            afChaikinMoney(nRec) = afSum(nRec) / afV(nRec)
-                        End If
-                        ' The oldest record is dropped only after the output is written, so the
-                        ' sums carry nPeriods - 1 records into the next pass. With nPeriods 3,
-                        ' record 5 uses records 3 to 5, then record 3 is removed before record 6
-                        ' is added.
-                        fMoneyFlowVolSum -= afAdx(nRec - (nPeriods - 1))
-                        fVolSum -= afVol(nRec - (nPeriods - 1))
-                    Else
+                If (nRec >= nStartRec + nPeriods - 1) Then
+                    afSum(nRec) = fMoneyFlowVolSum
+                    afV(nRec) = fVolSum
+                    ' Zero volume over the window gives FLT_FLOOR instead of a division.
+                    If (afV(nRec) = 0) Or (afHigh(nRec) - afLow(nRec) = 0) Then
                         afChaikinMoney(nRec) = FLT_FLOOR
+                    Else
+                        afChaikinMoney(nRec) = afSum(nRec) / afV(nRec)
                     End If
+                    ' The oldest record is dropped only after the output is written, so the
+                    ' sums carry nPeriods - 1 records into the next pass. With nPeriods 3,
+                    ' record 5 uses records 3 to 5, then record 3 is removed before record 6
+                    ' is added.
+                    fMoneyFlowVolSum -= afAdx(nRec - (nPeriods - 1))
+                    fVolSum -= afVol(nRec - (nPeriods - 1))
+                Else
+                    afChaikinMoney(nRec) = FLT_FLOOR
                 End If
 
             Next
