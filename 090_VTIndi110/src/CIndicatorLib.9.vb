@@ -131,11 +131,11 @@ Partial Public Class CIndicatorLib
                     afKlingerOscillator(lBar2) = afSignal(lBar2) - afMac(lBar2)
                 Next
 
-                ' The trigger is an EMA of the oscillator over nPeriods. Its result is not
-                ' checked, so True is returned even when this call fails.
-                If (indExpMovAvg(nStartBar + 1, nEndBar - (nStartBar + 1) + 1, afKlingerOscillator, _
+                ' The trigger is an EMA of the oscillator over nPeriods. When this call fails,
+                ' False is returned.
+                If Not (indExpMovAvg(nStartBar + 1, nEndBar - (nStartBar + 1) + 1, afKlingerOscillator, _
                                                                 nPeriods, afTrigger)) Then
-                    'Nothing to do
+                    Exit Function
                 End If
 
                 indKlingerOscillator = True
@@ -244,6 +244,9 @@ Partial Public Class CIndicatorLib
                 SeasonalityPerDay(oDPReference, nStartYear, nEndYear, afSeasonalityPerDayRef)
 
             SeasonalityPerDay = bCalc
+            If Not bCalc Then
+                Exit Function
+            End If
             ' singles seasonality
             For i = 0 To Math.Min(afSeasonalityPerDay.Length, afSeasonalityPerDayRef.Length) - 1
                 afSeasonalityPerDay(i) = afSeasonalityPerDay(i) - afSeasonalityPerDayRef(i)
@@ -530,7 +533,7 @@ Partial Public Class CIndicatorLib
         Try
             Dim nRecEnd As Integer, nRecStart As Integer
             Dim nInc As Integer, nIncInner As Integer, afSeasonality2() As Single, oTP As INSTradePeriodPC
-            Dim osdSegments As SortedList(Of Date, Single()), i As Integer, nAccum As Single
+            Dim osdSegments As SortedList(Of Date, Single()), i As Integer, nAccum As Single, abPeriodStart() As Boolean
 
             Seasonality2 = False
 
@@ -554,6 +557,7 @@ Partial Public Class CIndicatorLib
             End If
 
             ReDim afSeasonality(oDP.NumRec - 1)
+            ReDim abPeriodStart(oDP.NumRec - 1)
             ' With no segments, or fewer than nFloatingSize, False is returned with an all-zero
             ' output of NumRec elements.
             If osdSegments.Count = 0 OrElse (nFloatingSize > 0 AndAlso osdSegments.Count < nFloatingSize) Then
@@ -601,6 +605,8 @@ Partial Public Class CIndicatorLib
                     Continue For
                 End If
 
+                abPeriodStart(nRecEnd) = True
+
                 For nIncInner = 0 To afSeasonality2.Length - 1
                     If (nRecEnd + nIncInner) >= afSeasonality.Length Then
                         Exit For
@@ -618,6 +624,9 @@ Partial Public Class CIndicatorLib
                 nAccum = 1
 
                 For nInc = 0 To afSeasonality2.Length - 1
+                    If bResetEachYear AndAlso abPeriodStart(nInc) Then
+                        nAccum = 1
+                    End If
                     ' Zero or NaN counts as no data: the accumulated value is carried forward, and
                     ' leading ones stay 0. The result is a growth factor, not a percent: 2, 0 and
                     ' -1 give 1.02, 1.02 and 1.0098.
