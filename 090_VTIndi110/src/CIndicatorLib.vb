@@ -456,7 +456,7 @@ PROC_EXIT:
 
             ' The bars before the first full window are marked FLT_FLOOR as having no value.
             i = nStartRec
-            Do While i <= nNumRec And i < nStartRec + nPeriods - 1
+            Do While i <= nStartRec + nNumRec - 1 And i < nStartRec + nPeriods - 1
                 afDest1(i) = FLT_FLOOR
                 afDest4(i) = FLT_FLOOR
                 i = i + 1
@@ -631,7 +631,7 @@ PROC_EXIT:
                 indChoppiness = False
                 GoTo PROC_EXIT
             End If
-            If nPeriod < 1 Then
+            If nPeriod < 2 Then
                 indChoppiness = False
                 GoTo PROC_EXIT
             End If
