@@ -111,9 +111,9 @@ Block_Exit:
 		baCalcOK = oIndicators.indMarketBreadth(mnMarketBreadthIndicator, nExchanges, oDP, afRaw, nStartVP, nNumVP)
 
 		If Me.mbSmoothIt = True Then
-			' A simple moving average over nPeriods of the raw series. Its result replaces the
-			' success flag.
-			baCalcOK = oIndicators.indSimpleMovAvg(nStartVP, nNumVP, afRaw, nPeriods, afIndicator)
+			' A simple moving average over nPeriods of the raw series. It runs only when the raw
+			' series succeeded, and its result then sets the success flag.
+			baCalcOK = baCalcOK AndAlso oIndicators.indSimpleMovAvg(nStartVP, nNumVP, afRaw, nPeriods, afIndicator)
 		Else
 			' Unsmoothed, the output is the same array as the raw series.
 			afIndicator = afRaw
