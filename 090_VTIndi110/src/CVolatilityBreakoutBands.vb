@@ -81,7 +81,7 @@ Public NotInheritable Class CVolatilityBreakoutBands
 
                 ' The top band fills the long array and the bottom band fills the short array.
                 GetEntryFilterData = oIndicators.indVolatilityBreakoutRange(0, .NumRec, .ArrHigh(), .ArrLow(), .ArrClose(), CInt(Me.mafParamValue(0)), Me.mafParamValue(1), afLongIndicator, afShortIndicator, Nothing)
-                bSeperateArrays = False
+                bSeperateArrays = True
 
             End With
 
