@@ -110,11 +110,11 @@ Public NotInheritable Class CVotedSignalsInd
                     ' zone. Any other enuSignals value adds no marker.
                     Case enuSignals.enuSignalsLong
                         Call oPlotSignals.AddSignalToPlot(enuSignals.enuSignalsLong, _
-                                alData(lSignalNum), afLow(lSignalNum), _
+                                alData(lSignalNum), afLow(alData(lSignalNum)), _
                                 enuPCDChartZone.enuChartZonePricePlot)
                     Case enuSignals.enuSignalsShort
                         Call oPlotSignals.AddSignalToPlot(enuSignals.enuSignalsShort, _
-                                alData(lSignalNum), afHigh(lSignalNum), _
+                                alData(lSignalNum), afHigh(alData(lSignalNum)), _
                                 enuPCDChartZone.enuChartZonePricePlot)
                 End Select
             Next
