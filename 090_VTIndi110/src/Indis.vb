@@ -838,14 +838,16 @@ Public NotInheritable Class CCOTIndex
                         ' Yes, recompute range extremes
                         fRangeLo = FLT_CEILING
                         ' The range is rebuilt only when the departing value was one of the
-                        ' extremes. The rebuild scans the bars from nRefDate up to the bar before
-                        ' today, then adds today's value.
+                        ' extremes. The rebuild scans the bars from the report after nRefDate up
+                        ' to the bar before today, then adds today's value.
                         fRangeHi = FLT_FLOOR
-                        For nIdx As Integer = nRefDate To nAnchor - 1
+                        For nIdx As Integer = anDate(nToday - nPeriods + 1) To nAnchor - 1
                             fValue = afLong(nIdx) - afShort(nIdx) - afChangeOI(nIdx)
                             fRangeLo = Math.Min(fRangeLo, fValue) : fRangeHi = Math.Max(fRangeHi, fValue)
                         Next
                         ' Throw in today's value for good measure
+                        fRangeLo = Math.Min(fRangeLo, fCOI) : fRangeHi = Math.Max(fRangeHi, fCOI)
+                    Else
                         fRangeLo = Math.Min(fRangeLo, fCOI) : fRangeHi = Math.Max(fRangeHi, fCOI)
 
                     End If
