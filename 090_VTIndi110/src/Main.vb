@@ -139,8 +139,8 @@ Public NotInheritable Class CMedianPrice : Inherits CIndicatorBase
 			' Long and short filters use one series.
 			bSeperateArrays = False
 
-			' The filter series is built from the open and close arrays.
-			baRtnCalculated = oIndicatorLib.indMedianPrice(0, oNSDP.NumRec, oNSDP.ArrOpen, oNSDP.ArrClose, afLongIndicator)
+			' The filter series is built from the high and low arrays.
+			baRtnCalculated = oIndicatorLib.indMedianPrice(0, oNSDP.NumRec, oNSDP.ArrHigh, oNSDP.ArrLow, afLongIndicator)
 
 			' If the calculation fails, the function falls through and returns its default of
 			' False.
