@@ -60,6 +60,10 @@ Public Class CSWLevelData
 
                    oData.LoadData(oConn)
 
+               Else
+
+                   oReader.Close()
+
                End If
 
                Return oData
@@ -87,6 +91,7 @@ Public Class CSWLevelData
                ' order.
                sSQL = "SELECT [" & Me.Symbol & "].* FROM [" & Me.Symbol & "] ORDER BY [" & Me.Symbol & "].[Date];"
                oReader = oConn.GetDataReader(sSQL)
+               Try
 
                ' The arrays grow in steps of 100. For 250 rows the capacity goes from 100 to 200
                ' to 300, and the arrays are then cut back to 250.
@@ -132,7 +137,9 @@ Public Class CSWLevelData
                ReDim Preserve mabUsesLowerLvl(mnRecs - 1)
                ReDim Preserve mafLowerLvl(mnRecs - 1)
 
+               Finally
                oReader.Close()
+               End Try
 
            Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
