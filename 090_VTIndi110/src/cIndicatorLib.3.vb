@@ -229,7 +229,7 @@ End Function
         '
         For lCtr = nLBMax To 1 Step -1
             For lCtr2 = nLBMax - 1 To nLBMax - lCtr Step -1
-                fATR(lCtr - 1) = fATR(lCtr - 1) + fTR(lCtr2)
+                fATR(lCtr - 1) = fATR(lCtr - 1) + fTR(nStartRec + lCtr2)
             Next lCtr2
             fATR(lCtr - 1) = fATR(lCtr - 1) / lCtr
         Next lCtr
