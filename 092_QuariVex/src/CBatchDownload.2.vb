@@ -69,6 +69,9 @@ Partial Public Class CBatchDownload
 
         Dim sSymbolDescription As String
 
+        Dim bGWConnected As Boolean
+        Dim abTypeDownloaded() As Boolean
+
         gwconn = New CGatewayConn
         dsconn = New CDistributionConn
         bTempDownloaded = False
@@ -178,6 +181,7 @@ Partial Public Class CBatchDownload
                 bOmniDataInstalled = False
 
                 ReDim asSymbols(mnNumSymbolTypes - 1)
+                ReDim abTypeDownloaded(mnNumSymbolTypes - 1)
 
                 For nSymbolType = 0 To mnNumSymbolTypes - 1
                     If manSymbolType(nSymbolType) <> -1 Then
@@ -211,6 +215,7 @@ Partial Public Class CBatchDownload
 
             DownloadStatusNotify(enuDownloadStatus.enuMessage, ZenveLor.modLocalize.TL("Connecting to the gateway server..."))
             gwconn.Connect(modCommDataFeed.enuDataMode.enuEODBatch, sUserID, sPassWord, TimeSpan.FromSeconds(nWaitTime), True, loginData)
+            bGWConnected = True
 
             ' Status callbacks are attached only after the gateway connection succeeds.
             goDBCD.InitializeStatus(AddressOf OnFileStatus, AddressOf OnFileProgress, AddressOf ProcessIsCancelled)
@@ -292,6 +297,7 @@ Partial Public Class CBatchDownload
                             oFirstException = oException
                         Else
                             bTempDownloaded = True
+                            If bData Then abTypeDownloaded(nSymbolType) = True
                         End If
 
                         If bData Then
@@ -369,6 +375,7 @@ Partial Public Class CBatchDownload
 
             ZenveLor.modOTError.TraceInfo("Disconnecting from the gateway server...")
             gwconn.Disconnect()
+            bGWConnected = False
             ZenveLor.modOTError.TraceInfo("Disconnect from the gateway server completed.")
 
             ' An exception is raised only when no symbol type downloaded without error. If any
@@ -390,7 +397,7 @@ Partial Public Class CBatchDownload
             If bData Then
                 Dim aoHistoryPartialSymbolDB As CClientDatabase
                 For nSymbolType = 0 To mnNumSymbolTypes - 1
-                    If manSymbolType(nSymbolType) <> -1 Then
+                    If manSymbolType(nSymbolType) <> -1 AndAlso abTypeDownloaded(nSymbolType) Then
                         If goDBCD.IsDatabaseSetForPartialBatchDownload("US", manSymbolType(nSymbolType)) Then
                             aoHistoryPartialSymbolDB = goDBCD.GetSymbolsDatabase("US", manSymbolType(nSymbolType))
                             If Not aoHistoryPartialSymbolDB Is Nothing Then
@@ -478,6 +485,10 @@ Partial Public Class CBatchDownload
 
         Finally
             ' Runs on every exit from the Try, including thrown exceptions.
+            If bGWConnected Then
+                dsconn.Disconnect(True)
+                gwconn.Disconnect()
+            End If
             If Not muConcurrentUpdate Is Nothing Then
                 muConcurrentUpdate.ReleaseMutex()
             End If
