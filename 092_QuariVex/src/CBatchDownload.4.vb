@@ -383,7 +383,6 @@ Partial Public Class CBatchDownload
         Dim oUpdateHistState As CASyncStateHistUpdate = oAsyncResult
 
         moFrm.SetStatusMessageMinor(TL(IIf(oUpdateHistState.Data, "%1: Update History Database Completed.", "%1: Update Subscriptions Completed."), SymbolTypeDisplayName(oUpdateHistState.SymbolType)))
-        oUpdateHistState.Dispose()
 
     End Sub
 
