@@ -412,6 +412,7 @@ Partial Public Class CBatchDownload
         lHistoryStart = Date.Now.Ticks
         goDBUpdates.GetFileInfo(enuFileType.enuQuote, "US", nSymbolType, _
                                 #1/1/1970#, False, tFileInfo, nNumFiles)
+        nInitialOverallProgress = moFrm.ProgressOverall
 
         daLastUpdate = goDBCD.LastCompleteDate("US", nSymbolType)
         If nNumFiles > 0 Then
