@@ -125,8 +125,8 @@ Partial Public Class CBatchDownload
                 moUpdateHistThread.Sleep(1)
             Else
                 If nC Mod 10 = 0 Then
-                    moFrm.SetProgressFile(CInt((100 * nC / (slCorrectionsPost.Count + slCorrectionsPost.Count))))
-                    moFrm.SetProgressOverall(nStartProgressFileSymbols + CInt(dOverallPercent * nC / (slCorrectionsPost.Count + slCorrectionsPost.Count)))
+                    moFrm.SetProgressFile(CInt((100 * (slCorrectionsPre.Count + nC) / (slCorrectionsPre.Count + slCorrectionsPost.Count))))
+                    moFrm.SetProgressOverall(nStartProgressFileSymbols + CInt(dOverallPercent * (slCorrectionsPre.Count + nC) / (slCorrectionsPre.Count + slCorrectionsPost.Count)))
                     If moUpdateHistThread IsNot Nothing Then moUpdateHistThread.Sleep(5)
                     Application.DoEvents()
                 End If
