@@ -144,16 +144,16 @@ Partial Public Class CBatchDownload
 
         ' The True argument lets the reader detect the encoding from a byte order mark.
         sCmds = New StreamReader(sCmdFile, True)
-
-        sLine = sCmds.ReadLine()
-        If sLine Is Nothing Then Throw New ApplicationException(TL("Empty SQL commands file."))
-
-        vParts = sLine.Split("=".ToCharArray())
-        ' The first line must read key=version. A file whose version is above moVersionFCM is
-        ' rejected before any of its commands run; an equal or lower version is accepted.
-        If New Version(vParts(1)).CompareTo(moVersionFCM) > 0 Then Throw New ApplicationException(TL("Invalid version. SQL commands file not processed."))
-
         Try
+
+            sLine = sCmds.ReadLine()
+            If sLine Is Nothing Then Throw New ApplicationException(TL("Empty SQL commands file."))
+
+            vParts = sLine.Split("=".ToCharArray())
+            ' The first line must read key=version. A file whose version is above moVersionFCM is
+            ' rejected before any of its commands run; an equal or lower version is accepted.
+            If New Version(vParts(1)).CompareTo(moVersionFCM) > 0 Then Throw New ApplicationException(TL("Invalid version. SQL commands file not processed."))
+
             Do
                 sLine = sCmds.ReadLine
                 If sLine Is Nothing Then Exit Do
