@@ -166,10 +166,10 @@ Public Class CCriteriaRule
 		Get
 			Dim sNativeStack As String = String.Empty
 			Try
-				' Every read recomputes the filter for non-technical percentage rules, so a value
-				' stored through the setter is ignored in that case. Blank and formula types also
-				' take this branch if IsUsingPercentage is set.
-				If IsTechnicalRule = False AndAlso IsUsingPercentage Then
+				' Every read recomputes the filter for range-based percentage rules, so a value
+				' stored through the setter is ignored in that case. Other types use the stored
+				' text.
+				If IsFundamentalRule AndAlso IsUsingPercentage Then
 					SQLText = CreateDynamicSQLText()
 				Else
 					'otherwise, just use the stored text
