@@ -37,7 +37,7 @@ Public Class CCustomGroup
     End Sub
 
     ''' <summary>
-    ''' This overload leaves msPath unset, and Rename builds its new file name from msPath. Symbol
+    ''' This overload takes msPath from the file's directory, and Rename builds its new file name from msPath. Symbol
     ''' and Name both come from the file name, so they are equal here.
     ''' </summary>
     Public Overloads Sub Initialize(ByVal sFileName As String)
@@ -48,6 +48,7 @@ Public Class CCustomGroup
         Try
 
             msFileName = sFileName
+            msPath = Path.GetDirectoryName(sFileName)
             ParseFileName(sFileName, msSymbol, msName)
 
         Catch oEx As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
