@@ -79,6 +79,7 @@ Public Class CDistributionConn
         End If
         oConnInfo = New System.Net.IPEndPoint(oIPAddress, mnPort)
 
+        If moConnection IsNot Nothing Then moConnection.Disconnect()
         moConnection = New CConnection("", oConnInfo)
         moConnection.KeepAlive = True
         moConnection.ConnectTimeout = 60
@@ -506,7 +507,12 @@ Public Class CDistributionConn
         Dim aoOptions As List(Of IOptionContract)
         Dim oContract As COptionContract
         Dim sSym As String = VendorSymbol(sSymbol, sExchange, nSymbolType)
-        GetOptionChain(sSym, sCountry, sExchange, nSymbolType, dMarketDate, dLastUpdated, oOptionChainResult)
+        If Not moDataSemaphore.WaitOne(lTimeout, True) Then Throw New ApplicationException("Failed to retried the option's chain: Timeout.")
+        Try
+            GetOptionChain(sSym, sCountry, sExchange, nSymbolType, dMarketDate, dLastUpdated, oOptionChainResult)
+        Finally
+            moDataSemaphore.Release()
+        End Try
         If oOptionChainResult.nNumOptions = 0 Then
             Return New List(Of IOptionContract) 'no option chain
         End If
@@ -1287,7 +1293,7 @@ Public Class CDistributionConn
 
         moConnection.QueueOutput(oOutput)
         moConnection.FlushOutput()
-        GetInput(moConnection, mnTimeout, moHistThread, oInput)
+        GetInput(moConnection, mnTimeout, moOptionableHistThread, oInput)
         If oInput.Type = enuDataCommand.enuReply Then
             oHistory.nNumRecs = 0
             nError = oInput.GetByte(1)
@@ -1361,20 +1367,22 @@ Public Class CDistributionConn
     End Function
 
     Protected Sub DownloadQuoteFilesThread()
+        Dim oResult As CDownloadQuoteFilesResult = moDownloadResult
+        If oResult Is Nothing Then Return
         Try
-            DownloadQuoteFilesInternal(mnDownloadTimeout, moDownloadResult)
+            DownloadQuoteFilesInternal(mnDownloadTimeout, oResult)
 
         Catch e As Threading.ThreadAbortException
-            moDownloadResult.Exception = New CNSException(enuNSError.enuUserAbort)
-            moDownloadResult.SignalCompletion()
+            oResult.Exception = New CNSException(enuNSError.enuUserAbort)
+            oResult.SignalCompletion()
 
         Catch e As Exception
-            moDownloadResult.Exception = e
+            oResult.Exception = e
 
         End Try
 
-        moDownloadResult.InvokeCallback()
-        moDownloadResult.SignalCompletion()
+        oResult.InvokeCallback()
+        oResult.SignalCompletion()
     End Sub
 
     Public Sub DownloadQuoteFilesInternal(ByVal nTimeout As TimeSpan, ByRef oResult As CDownloadQuoteFilesResult)
