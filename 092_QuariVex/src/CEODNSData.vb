@@ -363,9 +363,13 @@ Partial Public Class CEODNSData
         End Try
     End Function
     Private Sub SetStatusMsg(ByVal sFormat As String, ByVal ParamArray aoArg() As Object)
-        ' sFormat is a composite format string. Text containing braces must have them doubled, or
-        ' String.Format throws FormatException.
-        msStatusMessage = String.Format(sFormat, aoArg)
+        ' With arguments, sFormat is a composite format string. Text containing braces must have them
+        ' doubled, or String.Format throws FormatException. Without arguments it is used as is.
+        If aoArg Is Nothing OrElse aoArg.Length = 0 Then
+            msStatusMessage = sFormat
+        Else
+            msStatusMessage = String.Format(sFormat, aoArg)
+        End If
     End Sub
     Private Sub WaitResult(ByVal oResult As IAsyncResult, ByVal nTimeout As TimeSpan)
         Dim dStartTime As Date = Date.Now
