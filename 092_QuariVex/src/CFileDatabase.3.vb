@@ -124,6 +124,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
         Exit Sub
       End If
       Dim sCorr As CSymbolCorrection
+      Try
       ' Corrections are grouped by walking the list in key order. Each time the country or type
       ' changes, the group so far is merged into its file and saved, and the next file is
       ' opened. If one country/type shows up in runs that are not next to each other, its file
@@ -160,13 +161,14 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
           ' The list starts fresh for each group. An empty file leaves it empty. The result of
           ' LoadCorrections is not checked here.
           oCurCorrections = New SortedList()
+          bCurDateFormat = False
           If (oCurFile.Length > 0) Then
             ReDim sCorrData(oCurFile.Length - 1)
             oCurFile.Read(sCorrData, 0, sCorrData.Length)
             CorrStore = New MemoryStream(sCorrData)
             Try
-              ' LoadCorrections sets this flag from the file it reads. It is only assigned when
-              ' the file has content.
+              ' LoadCorrections sets this flag from the file it reads. It is reset for every
+              ' group, so an empty file keeps the caller's format.
               bCurDateFormat = False
               LoadCorrections(CorrStore, sCurCorFile, sCountry, eCurSymbolType, bCurDateFormat, oCurCorrections)
             Finally
@@ -192,6 +194,11 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
         ' Now add this correction to the transaction list.
         transactionCorr.Add(sCorr.tSymbol.sSymbol, sCorr)
       Next
+      Catch
+        If (oCurFile IsNot Nothing) Then CloseFile(oCurFile, mbFileLocking)
+        oCurFile = Nothing
+        Throw
+      End Try
     End If
 
     ' We need to process the last file.  When do we save the corrections file for this load.
@@ -806,7 +813,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
   ByRef bTimeStamps As Boolean, ByRef listCorrections As SortedList) As Boolean
     Dim sFunData As String
 
-    LoadFundamentals(sCountry, nType, dDate, sFunData)
+    Return LoadFundamentals(sCountry, nType, dDate, sFunData)
 
   End Function
 
@@ -953,7 +960,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
         oNewField = 0
 
       Case Else
-        Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", CStr(oNewField)))
+        Throw New ApplicationException(TL("ConvertNullToValue: Data type not handled [%1]", oOldField.GetType.ToString))
 
     End Select
 
