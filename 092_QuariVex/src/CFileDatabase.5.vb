@@ -113,11 +113,11 @@ Partial Public Class CFileDatabase
 			nIndex1 = Not nIndex1
 		End If
 		
-		' On a miss the end becomes the insertion point, clamped to the last bar when dEndDate is
-		' past all bars.
+		' On a miss the end becomes the bar just before the insertion point, clamped to the last
+		' bar when dEndDate is past all bars.
 		nIndex2 = System.Array.BinarySearch(atAllBars, dEndDate)
 		If nIndex2 < 0 Then
-			nIndex2 = Not nIndex2
+			nIndex2 = (Not nIndex2) - 1
 			
 			If nIndex2 >= nNumAllBars Then 
                 nIndex2 = nNumAllBars - 1
@@ -440,7 +440,7 @@ Partial Public Class CFileDatabase
 		If Not DirectoryExists(sDir) Then MkDir(sDir)
 		' With no readable history the new bars are saved as given, so they must already be in
 		' ascending date order.
-		If Not LoadHistory(tSymbol, atCurrentBars, nNumCurrentBars) Then
+		If Not LoadUnadjustedHistory(tSymbol, atCurrentBars, nNumCurrentBars) Then
 			SaveHistory(tSymbol, atBars, nNumBars, False)
 			bDirty = True
 		Else
@@ -500,7 +500,7 @@ Partial Public Class CFileDatabase
 		Dim i As Integer
 		
 		
-		If Not LoadHistory(tSymbol, atBars, nNumBars) Then Exit Sub
+		If Not LoadUnadjustedHistory(tSymbol, atBars, nNumBars) Then Exit Sub
 		nIndex1 = System.Array.BinarySearch(atBars, dStartDate)
 		If nIndex1 < 0 Then
             nIndex1 = Not nIndex1
@@ -535,6 +535,22 @@ Partial Public Class CFileDatabase
         End If
 		
 	End Sub
+	
+	Private Function LoadUnadjustedHistory(ByVal tSymbol As TypeSymbol, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
+		
+		' The bars as stored, without the split and dividend adjustments LoadHistory applies.
+		Dim sFileName As String = GetHistoryFileName(tSymbol)
+		Dim oStream As System.IO.FileStream
+		
+		If Not File.Exists(sFileName) Then Return False
+		oStream = OpenFile(sFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read, False, LOCK_TIMEOUT)
+		Try
+			Return LoadHistory(oStream, tSymbol, sFileName, atBars, nNumBars)
+		Finally
+			CloseFile(oStream, False)
+		End Try
+		
+	End Function
 	
 	Public Sub DeleteSymbol(ByVal tSymbol As TypeSymbol)
 		
@@ -646,6 +662,7 @@ Partial Public Class CFileDatabase
 		' Lists are concatenated in manAllTypes order. atSymbols stays Nothing when no type adds
 		' symbols.
 		For i = 0 To manAllTypes.Length - 1
+			nNumSymbolsList = 0
 			Call GetFilteredSymbolList(sCountry, manAllTypes(i), False, 0, 0, a_tSymbolList, nNumSymbolsList)
 			If nNumSymbolsList > 0 Then
 				ReDim Preserve atSymbols(nNumSymbols + nNumSymbolsList - 1)
@@ -836,7 +853,7 @@ Partial Public Class CFileDatabase
 		
 		tInfo.tLastBar = atBars(nNumBars - 1).tQuote
 		
-		Call SetHistoryInfo(tSymbol.sCountry, tSymbol.nType, tSymbol.sSymbol, tInfo, False)
+		Call SetHistoryInfo(tSymbol.sCountry, tSymbol.nType, tSymbol.sSymbol, tInfo, bRefresh)
 		
 	End Sub
 
