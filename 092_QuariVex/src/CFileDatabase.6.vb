@@ -59,6 +59,7 @@ Partial Public Class CFileDatabase
         Dim bSkipDate As Boolean
         Dim i As Integer, nStartPos As Integer
         Dim nType As enuSymbolType
+        Dim tOld As TypeHistoryInfo
         ' The count restarts at zero on every call. An array passed in is regrown and
         ' overwritten from index 0.
         nNumSymbols = 0
@@ -73,8 +74,8 @@ Partial Public Class CFileDatabase
         nType = SymbolListToTypeEx(sList)
 
         asDirectories = dirRoot.GetDirectories()
-        If sStartSymbol.Length = 0 Then
-            If sStartSymbol.Length > 0 Then sStartSymbol = Left(sStartSymbol, 1)
+        If sStartWithLetter.Length = 0 Then
+            If sStartSymbol.Length > 0 Then sStartWithLetter = Left(sStartSymbol, 1)
         End If
 
         For Each dirInfo In asDirectories
@@ -119,7 +120,7 @@ Partial Public Class CFileDatabase
                                 bSkipDate = False
 
                                 If Not oList Is Nothing Then
-                                    oList.Add(atSymbols(i).tSymbol.sSymbol)
+                                    If GetSymbolInfoFromFileInternal(afFiles(i).FullName, nType, tOld) Then oList.Add(tOld.tSymbol.sSymbol)
                                 End If
                             End If
                         End If
@@ -153,7 +154,7 @@ Partial Public Class CFileDatabase
                             bSkipDate = False
 
                             If Not oList Is Nothing Then
-                                oList.Add(atSymbols(i).tSymbol.sSymbol)
+                                If GetSymbolInfoFromFileInternal(afFiles(i).FullName, nType, tOld) Then oList.Add(tOld.tSymbol.sSymbol)
                             End If
                         End If
                     End If
@@ -750,7 +751,7 @@ Partial Public Class CFileDatabase
 
         If File.Exists(sFileName) Then File.Copy(sFileName, sTmpFileName)
 
-        oFileWriter = New StreamWriter(sTmpFileName, False)
+        oFileWriter = New StreamWriter(sTmpFileName, True)
         Try
             SaveCorporateActionsRecord(oFileWriter, oRow, sExceptColumns)
 
@@ -868,7 +869,7 @@ Partial Public Class CFileDatabase
         ' database, overwriting any existing copy.
         For i = 0 To nNumFiles - 1
             oFileInfo = New FileInfo(asFiles(i))
-            sDstPath = sDstDbDir & oFileInfo.DirectoryName.Substring(msRootPath.Length + 1)
+            sDstPath = sDstDbDir & oFileInfo.DirectoryName.Substring(msRootPath.Length)
             If Not DirectoryExists(sDstPath) Then MkDir(sDstPath)
 
             sDstFile = sDstPath & "\" & oFileInfo.Name
