@@ -109,7 +109,7 @@ Partial Public Class CFileDatabase
 
     ' The loop sizes the array exactly, so this only trims when there is no subfolder and the
     ' caller passed a longer array.
-    If asFiles.Length <> nNumFiles Then
+    If asFiles Is Nothing OrElse asFiles.Length <> nNumFiles Then
       ReDim Preserve asFiles(nNumFiles - 1)
     End If
 
