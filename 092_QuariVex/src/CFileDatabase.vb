@@ -295,13 +295,14 @@ Partial Public Class CFileDatabase
                 If oProcess.ExitCode <> 0 Then
                     Throw New CNSException(enuNSError.enuConfigError, String.Format("Couldn't map the database drive. NET process exit code={0}", oProcess.ExitCode))
                 End If
-
+                msMapDrive = sDrive
+            Else
+                msMapDrive = ""
             End If
 
 			sRoot = sDrive & "\"
-			' The drive is recorded even when it was already there and not mapped by this call.
-			' Terminate will then delete that mapping too.
-			msMapDrive = sDrive
+			' The drive is recorded only when this call mapped it, so Terminate deletes only
+			' a mapping made here.
 		Else
 			sRoot = sShare
 			msMapDrive = ""
