@@ -618,7 +618,7 @@ Public NotInheritable Class CCalc_WildersPivots
         Try
             ' Returns False for any bar that has not been calculated: bars before the ATR warm-up,
             ' runs that stopped early, or arrays cleared by Dispose. Bar 0 is never valid.
-            If manPivotType Is Nothing OrElse manPivotType(nRec) = 0 Then
+            If manPivotType Is Nothing OrElse nRec <= 0 OrElse nRec > manPivotType.Length - 1 OrElse manPivotType(nRec) = 0 Then
                 WildersPivotData = False
             ElseIf manHighBar Is Nothing OrElse nRec <= 0 OrElse nRec > manHighBar.Length - 1 Then
                 WildersPivotData = False

@@ -52,6 +52,7 @@ Partial Public Class CIndicatorLib
             For nRec = nStartRec To nEndRec
                 afTPOVolume(0) += afVol(nRec)
             Next nRec
+            fMaxVolume = afTPOVolume(0)
             nMVPIndex = 0
             Return True
         End If
