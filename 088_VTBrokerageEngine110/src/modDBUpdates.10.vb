@@ -366,7 +366,11 @@ Partial Friend Module modDBUpdates
     oWriter.Write(oTradeStep.Completed)
     oWriter.Write(oTradeStep.StartDate.ToOADate)
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-    oWriter.Write(oTradeStep.Conditions.Count)
+    Dim nCount As Integer
+    For Each oCondition In oTradeStep.Conditions
+      If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nCount += 1
+    Next
+    oWriter.Write(nCount)
 
     For Each oCondition In oTradeStep.Conditions
       If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then

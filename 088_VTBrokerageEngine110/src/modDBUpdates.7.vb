@@ -47,8 +47,12 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ITradeCondition
+        Dim nCount As Integer
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nCount += 1
+        Next
+        oWriter.Write(nCount)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5D(oCondition, oWriter)
@@ -639,8 +643,12 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        oWriter.Write(oTradeStep.Conditions.Count)
         Dim oCondition As ITradeCondition
+        Dim nCount As Integer
+        For Each oCondition In oTradeStep.Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then nCount += 1
+        Next
+        oWriter.Write(nCount)
         For Each oCondition In oTradeStep.Conditions
             If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5K(oCondition, oWriter)

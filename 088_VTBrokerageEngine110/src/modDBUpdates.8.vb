@@ -256,7 +256,11 @@ Next
 		oWriter.Write(oTradeStep.Completed)
 		oWriter.Write(oTradeStep.StartDate.ToOADate)
 		oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-		oWriter.Write(oTradeStep.Conditions.Count)
+		Dim nCount As Integer
+		For Each oCondition In oTradeStep.Conditions
+			If oCondition.ConditionType <> enuConditionType.enuUndefined Then nCount += 1
+		Next
+		oWriter.Write(nCount)
 		For Each oCondition In oTradeStep.Conditions
 			If oCondition.ConditionType <> enuConditionType.enuUndefined Then TradeConditionToBinary2007PR2C(oCondition, oWriter)
 		Next
@@ -566,7 +570,11 @@ Dim dSingle As Double
 			oWriter.Write(oTradeStep.Completed)
 			oWriter.Write(oTradeStep.StartDate.ToOADate)
 			oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-			oWriter.Write(oTradeStep.Conditions.Count)
+			Dim nCount As Integer
+			For Each oCondition In oTradeStep.Conditions
+				If oCondition.ConditionType <> enuConditionType.enuUndefined Then nCount += 1
+			Next
+			oWriter.Write(nCount)
 			For Each oCondition In oTradeStep.Conditions
 				If oCondition.ConditionType <> enuConditionType.enuUndefined Then 
                 TradeConditionToBinary2007PR3A(oCondition, oWriter)
