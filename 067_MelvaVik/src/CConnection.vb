@@ -964,7 +964,7 @@ Partial Public Class CConnection
         Dim nPkt, nLen, nNumBytes As Integer
 
         Try
-            oFileStream = New FileStream(sFileName, IO.FileMode.Open)
+            oFileStream = New FileStream(sFileName, IO.FileMode.Open, IO.FileAccess.Read)
             If bBlock Then
                 ' The socket is switched to blocking so that Send waits until the socket accepts
                 ' the data. The original mode is restored in Finally, even on failure.
@@ -1241,6 +1241,7 @@ Partial Public Class CConnection
                     End If
                 End If
             End If
+            If Not bSetWriterLock Then moSockLock.AcquireWriterLock() : bSetWriterLock = True
             ResetInput()
             ResetOutput()
         Finally

@@ -871,7 +871,7 @@ Public Class CConnection
 
     Try
       ' Open the file.
-      fs = New FileStream(sFileName, FileMode.Open)
+      fs = New FileStream(sFileName, FileMode.Open, FileAccess.Read)
 
       '  Temporarily set this to the blocking mode, if blocking is being used.
       If bBlock Then bBlocking = moSocket.Blocking : moSocket.Blocking = True
@@ -1131,6 +1131,7 @@ Public Class CConnection
       End If
 
       ' Reset the socket.
+      If Not bLockedForWrite Then moSockLock.AcquireWriterLock() : bLockedForWrite = True
       ResetInput() : ResetOutput()
     Finally
       If bLockedForWrite Then moSockLock.ReleaseWriterLock()
