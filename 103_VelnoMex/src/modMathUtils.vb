@@ -255,7 +255,7 @@ Public Module modMathUtils
         Try
             ' Shifts the decimal point until the fraction is within 1E-8, capped at 8 digits. For
             ' example, 1.25 becomes 12.5 and then 125, giving 2; whole numbers give 0.
-            Do While nDecimals < 8 And Math.Abs(fNumber - CSng(Math.Floor(fNumber))) > 0.00000001
+            Do While nDecimals < 8 And Math.Abs(fNumber - Math.Floor(fNumber)) > 0.00000001
                 fNumber = fNumber * 10
                 nDecimals = nDecimals + 1
             Loop
