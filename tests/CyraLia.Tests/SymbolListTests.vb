@@ -37,4 +37,23 @@ Public Class SymbolListTests
         Assert.Equal("", LoggedErrors())
     End Sub
 
+    ''' <summary>
+    ''' A future's contract dates: the first notice day a rule names, and the contract month that a
+    ''' start late in a month moves to.
+    ''' </summary>
+    <Fact>
+    Public Sub ContractDatesOfAFuture()
+        NewFolder()
+        Using oForm As New frmSymbolList
+            ' 1 March 2024 is a Friday, and the day after February's last Friday.
+            Assert.Equal(#3/1/2024#, oForm.CalcFND("1ST FRIDAY CURRENT", #3/15/2024#))
+            Assert.Equal(#2/23/2024#, oForm.CalcFND("LAST FRIDAY CURRENT", #2/10/2024#))
+            ' A start on 31 January moves to the February contract, not into March.
+            Dim sContract As String = Nothing, dContract As Date = #1/31/2024#
+            Assert.Equal("ESG4", oForm.FutureSym("ES", "GJMQVZ", sContract, dContract))
+            Assert.Equal(#2/29/2024#, dContract)
+        End Using
+        Assert.Equal("", LoggedErrors())
+    End Sub
+
 End Class

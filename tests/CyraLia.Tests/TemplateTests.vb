@@ -62,4 +62,18 @@ Public Class TemplateTests
         Assert.Equal("", LoggedErrors())
     End Sub
 
+    ''' <summary>A template asked for by name that has no file yet (create if missing, as the plug-ins ask through IChartTemplateManager) is made in ChartTemplates\ and listed there; deleting it takes it off the list.</summary>
+    <Fact>
+    Public Sub AMissingTemplateAskedForIsMadeInTheTemplatesFolder()
+        NewFolder()
+        Dim oMgr As CChartTemplateMgr = moTemplates
+        Dim oTemplate As CChartTemplate = oMgr.GetTemplate("Made", True)
+        Assert.True(oTemplate IsNot Nothing, ErrorLog())
+        Assert.Equal("Made", oTemplate.Name)
+        Assert.True(oMgr.TemplateTree.Item("Made") IsNot Nothing, "the templates' list shows it")
+        oMgr.Delete("Made")
+        Assert.True(oMgr.TemplateTree.Item("Made") Is Nothing, "deleting takes it off the list")
+        Assert.Equal("", LoggedErrors())
+    End Sub
+
 End Class

@@ -51,4 +51,19 @@ Public Class SymbolListTests
         Assert.Equal("Watch", atReloaded(0).sSubGroup)
     End Sub
 
+    ''' <summary>A custom group loaded from its file, as at the program's start, renamed: its file takes the new name.</summary>
+    <Fact>
+    Public Sub CustomGroupLoadedFromItsFileIsRenamed()
+        Dim sPath As String = IO.Path.Combine(moFolder.Folder, "Groups")
+        IO.Directory.CreateDirectory(sPath)
+        IO.File.WriteAllText(IO.Path.Combine(sPath, "Tech.TXT"), "ACME" & vbCrLf)
+        Dim oManager As New CCustomGroupManager
+        oManager.Initialize(sPath)
+
+        oManager.RenameGroup("Tech", "Chips")
+
+        Assert.True(IO.File.Exists(IO.Path.Combine(sPath, "Chips.TXT")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(sPath, "Tech.TXT")))
+    End Sub
+
 End Class

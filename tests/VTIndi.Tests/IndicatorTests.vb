@@ -121,6 +121,29 @@ Public Class IndicatorTests
     End Sub
 
     <Fact>
+    Public Sub TheMedianPriceFilterIsTheMidpointOfHighAndLow()
+        ' (12 + 8) / 2, not the open and close's (9 + 10) / 2.
+        Assert.Equal(New Single() {10}, Compute(CreateIndicator("CMedianPrice"), New CMadeSeries(Bar(9, 12, 8, 10))))
+    End Sub
+
+    <Fact>
+    Public Sub AFlatBarOrAnUnchangedCloseStaysInTheWindow()
+        ' Chaikin money flow over 2 bars: money flow volumes 500, 0 (no range), 1000 and -1000 of
+        ' 1000 each give 1000 / 2000 and 0 / 2000 on bars 2 and 3.
+        Dim afHigh() As Single = {12, 11, 12, 12}, afLow() As Single = {10, 11, 10, 10}, afClose() As Single = {11.5, 11, 12, 10}
+        Dim afCMF() As Single = Nothing
+        Assert.True(Library().indChaikinMoneyFlow(0, 4, 2, afHigh, afLow, afClose, New Single() {1000, 1000, 1000, 1000}, afCMF))
+        Assert.Equal(0.5F, afCMF(2), 4)
+        Assert.Equal(0.0F, afCMF(3), 4)
+
+        ' VHF over 2 closes: 10, 12, 11, 11 give (12 - 11) / 3 on bar 2 and (11 - 11) / 1 on bar 3.
+        Dim afVHF() As Single = Nothing
+        Assert.True(Library().indVerticalHorizontalFilter(0, 4, New Single() {10, 12, 11, 11}, 2, afVHF))
+        Assert.Equal(1 / 3.0F, afVHF(2), 4)
+        Assert.Equal(0.0F, afVHF(3), 4)
+    End Sub
+
+    <Fact>
     Public Sub BollingerBandsLieTheDeviationsAroundTheAverage()
         ' 3 bars, 2 deviations: 10, 12, 14 average 12 with a deviation of sqrt(8 / 3); 12, 14, 13
         ' average 13 with sqrt(2 / 3). Longs get the upper band, shorts the lower.

@@ -198,4 +198,40 @@ Public Class FormsTests
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' A signal with stops placed on a chart of MADE opens its settings window (the stops and
+    ''' exits panel) from its Settings command, and closes again without an error.
+    ''' </summary>
+    <Fact>
+    Public Sub SignalWithStopsOpensItsSettings()
+        NewFolder()
+        Dim oLib As New CVotingEngineLib
+        oLib.InitError(msDir, "VotingEngine.log")
+        oLib.Initialize()
+        modSDK.InitializeStops(msDir, New SortedList)
+        Dim aafBars(9)() As Single
+        For i As Integer = 0 To 9
+            aafBars(i) = New Single() {100 + i, 101 + i, 99 + i, 100 + i}
+        Next
+        Dim oSignal As New CSignalWithStops
+        oSignal.Initialize(MadeObject(Of IOTPicture).Make(), Nothing, New CMadeSymbol(aafBars))
+
+        Dim bShown As Boolean
+        Dim oTimer As New Timer() With {.Interval = 100}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each oForm As Form In Application.OpenForms
+                                        If oForm.Visible AndAlso TypeOf oForm Is frmSignalWithStopsSettings Then
+                                            bShown = True
+                                            oForm.Close()
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+        oSignal.DoSettings(Nothing)
+        oTimer.Stop()
+        Assert.True(bShown, ErrorLog())
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
 End Class
