@@ -77,7 +77,6 @@ Friend Class frmEditExchange
 				' Takes the 1-based "#" cell of the selected row, not its grid position, because
 				' the view is sorted differently from the session list.
 				aSessionIdx.Add(CInt(tdbSessions.Item(tdbSessions.SelectedRows.Item(i), 0)) - 1)
-				mdvSessions.Delete(tdbSessions.SelectedRows.Item(i))
 			Next i 
 			
 			aSessionIdx.Sort()
