@@ -102,8 +102,7 @@ Inherits CProtocolBase
       Disconnect()
 
       Monitor.Enter(Me)
-      ' Only OnClientConnectionConnected sets this back to True.
-      mbConnected = False
+      ' Disconnect has cleared mbConnected; only OnClientConnectionConnected sets it back to True.
       CreateConnection(5)
       Monitor.Exit(Me)
    End Sub
