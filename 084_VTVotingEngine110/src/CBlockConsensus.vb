@@ -713,11 +713,6 @@ Partial Public Class CBlockConsensus
             End If
 
             oIni.Dispose()
-
-            ' This also closes a connection the caller supplied already open.
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
             oIni.Dispose()
             oIni = Nothing
 
@@ -729,7 +724,6 @@ Partial Public Class CBlockConsensus
             If oConn IsNot Nothing Then
                 oConn.Close()
                 oConn.Dispose()
-                oConn = Nothing
             End If
         End Try
     End Sub

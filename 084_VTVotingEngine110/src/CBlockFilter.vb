@@ -3730,9 +3730,10 @@ ErrTrap:
             'Remove filters of the given name root from the collection 
             gcolAllfiltersPath.Clear()
             Dim sPath As String
+            sNameRoot = CIDE.ScriptNameFix(sNameRoot)
             For nIndex = 0 To colOld.Count - 1
                 sPath = CType(colOld.GetByIndex(nIndex), String)
-                If InStr(sPath, CIDE.ScriptNameFix(sNameRoot), CompareMethod.Text) <= 0 Then
+                If InStr(sPath, sNameRoot, CompareMethod.Text) <= 0 Then
                     gcolAllfiltersPath.Add(colOld.GetKey(nIndex), colOld.GetByIndex(nIndex))
                 End If
             Next
@@ -3745,10 +3746,11 @@ ErrTrap:
             Dim nIndex As Integer
             Dim nCounter As Integer
             Dim sPath As String
+            sNameRoot = CIDE.ScriptNameFix(sNameRoot)
             For nIndex = gcolAllfiltersPath.Count - 1 To 0 Step -1
                 sPath = CType(gcolAllfiltersPath.GetByIndex(nIndex), String)
 
-                If InStr(sPath, CIDE.ScriptNameFix(sNameRoot), CompareMethod.Text) > 0 Then
+                If InStr(sPath, sNameRoot, CompareMethod.Text) > 0 Then
                     'Is the instance in this strategy?
                     For nCounter = 0 To tErrors.Length - 1
                         If InStr(sPath, tErrors(nCounter).sName, CompareMethod.Text) > 0 Then

@@ -126,12 +126,6 @@ Partial Public Class CBlockScoring
         oIni.SaveData("General", "SettingsDate", mdSettingsDate)
       End If
 
-      oIni.Dispose()
-      oADOConn2.Close()
-      oADOConn2.Dispose()
-      oADOConn2 = Nothing
-      oIni.Dispose()
-      oIni = Nothing
       ' What is in memory now matches the strategy file.
       mbDirty = False
 

@@ -428,8 +428,6 @@ Imports ZenveLor.modMain
                 oIni.SaveData("General", "SettingsDate", mdSettingsDate)
             End If
 
-            oIni.Dispose()
-            oIni = Nothing
             ' Freshly loaded settings match the file, so nothing is pending.
             mbDirty = False
             Finally

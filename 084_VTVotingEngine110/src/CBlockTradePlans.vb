@@ -411,13 +411,6 @@ Partial Public Class CBlockTradePlans
 
             moTradePlanMgr.UpdateSDKCollections()
 
-            oIni.Dispose()
-            oIni = Nothing
-            ' The connection is closed here even when it was built from the caller's oADOConn.
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
-
             ' Everything in memory now matches what was just read, so nothing is pending.
             Me.mbDirty = False
 
@@ -480,12 +473,7 @@ Partial Public Class CBlockTradePlans
             ' made only to moTemplate is lost here and is never written to the database.
             moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
 
-            oIni.Dispose()
-            oIni = Nothing
             mbDirty = False
-
-            oConn.Dispose()
-            oConn = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
@@ -649,10 +637,6 @@ Partial Public Class CBlockTradePlans
             If oConn.TableExists(Me.msUniqueID & "_Data") Then
                 oConn.ExecuteNonQuery("DROP TABLE [" & Me.msUniqueID & "_Data]")
             End If
-
-            oConn.Close()
-            oConn.Dispose()
-            oConn = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)

@@ -270,10 +270,6 @@ Partial Public Class CStrategyManager
       Me.msBadSystemNames = sTriStateOut
 
       'tidy up
-      oConnection.Close()
-      oConnection.Dispose()
-      oConnection = Nothing
-
       colStrategies.Clear()
       colStrategies = Nothing
 
