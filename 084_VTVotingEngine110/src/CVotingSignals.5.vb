@@ -502,7 +502,7 @@ Partial Public Class CVotingSignals
                     If nCompare <> 0 Then Return nCompare
                 Next
 
-            ElseIf Not (anLongScore Is Nothing And anShortScore Is Nothing And oSignals.anLongScore Is Nothing And oSignals.anShortScore Is Nothing) Then
+            Else
                 ' When both sides lack a score array they compare equal. Otherwise this side sorts
                 ' after the other when the other lacks a score array, and before it otherwise.
                 If (oSignals.anLongScore Is Nothing Or oSignals.anShortScore Is Nothing) And (anLongScore Is Nothing Or anShortScore Is Nothing) Then Return 0

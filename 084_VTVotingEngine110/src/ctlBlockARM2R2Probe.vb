@@ -53,16 +53,11 @@ Friend Class ctlBlockARM2R2Probe
                 ' The name must match the embedded resource name exactly, or the stream is Nothing
                 ' and FromStream fails.
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
-                ' Image.FromStream needs the stream to stay open while the image is in use.
-                ReleaseIcon()
-                picArm2R2.Image = Image.FromStream(istream)
-                m_oIconStream = istream
+                ShowIcon(istream)
             ElseIf nSigNeededMotive = -1 Then
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
-                ReleaseIcon()
-                picArm2R2.Image = Image.FromStream(istream)
-                m_oIconStream = istream
+                ShowIcon(istream)
             ElseIf nVotedSignal <> 0 Then
                 'Two Cases, Now, if it voted for a signal and there just wasn' a K-B Entry, Use and X (Note, this shouldn't happen as
                 'ListboxItemsToTag should now be throwing out too low of probabilities)
@@ -70,19 +65,22 @@ Friend Class ctlBlockARM2R2Probe
 
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
-                ReleaseIcon()
-                picArm2R2.Image = Image.FromStream(istream)
-                m_oIconStream = istream
+                ShowIcon(istream)
             End If
         End With
     End Sub
 
-    Private Sub ReleaseIcon()
+    ''' <summary>
+    ''' Shows the icon read from oStream, releasing the previous icon and its stream. The stream is
+    ''' kept, because Image.FromStream needs it open while the image is in use.
+    ''' </summary>
+    Private Sub ShowIcon(ByVal oStream As System.IO.Stream)
         Dim oOld As Image = picArm2R2.Image
         picArm2R2.Image = Nothing
         If oOld IsNot Nothing Then oOld.Dispose()
         If m_oIconStream IsNot Nothing Then m_oIconStream.Dispose()
-        m_oIconStream = Nothing
+        m_oIconStream = oStream
+        picArm2R2.Image = Image.FromStream(oStream)
     End Sub
 
     ''' <summary>

@@ -53,29 +53,26 @@ Friend Class ctlBlockARM2R3Probe
         ' icon stays.
         If nSignal = 1 Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
-            ReleaseIcon()
-            picARM2R3.Image = Image.FromStream(oStream)
-            moIconStream = oStream
+            ShowIcon(oStream)
         ElseIf nSignal = -1 Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
-            ReleaseIcon()
-            picARM2R3.Image = Image.FromStream(oStream)
-            moIconStream = oStream
+            ShowIcon(oStream)
         ElseIf Not (nVotedSignal = 0) Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
-            ReleaseIcon()
-            picARM2R3.Image = Image.FromStream(oStream)
-            moIconStream = oStream
+            ShowIcon(oStream)
         End If
 
     End Sub
 
-    Private Sub ReleaseIcon()
+    ' Shows the icon read from oStream, releasing the previous icon and its stream. The stream is
+    ' kept, because Image.FromStream needs it open while the image is in use.
+    Private Sub ShowIcon(ByVal oStream As IO.Stream)
         Dim oOld As Image = picARM2R3.Image
         picARM2R3.Image = Nothing
         If oOld IsNot Nothing Then oOld.Dispose()
         If moIconStream IsNot Nothing Then moIconStream.Dispose()
-        moIconStream = Nothing
+        moIconStream = oStream
+        picARM2R3.Image = Image.FromStream(oStream)
     End Sub
 
 

@@ -57,10 +57,9 @@ Friend Class ctlBlockSystemTestingProbe
         Dim oRes As New VTVotingEngineResource110.VotingEngineResource
         ' The Signal column's text is never shown. The handler paints an icon in its place.
         tdbSystems.Splits(0).DisplayColumns(1).OwnerDraw = True
-        If moLongImage IsNot Nothing Then moLongImage.Dispose()
-        If moShortImage IsNot Nothing Then moShortImage.Dispose()
-        moLongImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico"))
-        moShortImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico"))
+        ' The icons are read once and kept for later setups.
+        If moLongImage Is Nothing Then moLongImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico"))
+        If moShortImage Is Nothing Then moShortImage = Image.FromStream(oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico"))
 
     End Sub
     Private Sub LoadGrid(ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, _

@@ -549,24 +549,18 @@ Friend Class frmBlockConsensus
 		Else
 			sCutoff = Trim(txtShortCutoff.Text)
 		End If
-		If Len(sCutoff) = 0 Then
+		If IsNumeric(sCutoff) = False Then
 			MsgBox(TL("The " & CStr(IIf(bLong, "long", "short")) & " filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+			' Exit Function leaves the Boolean result at its default of False.
 			Exit Function
-		End If
-		If Len(sCutoff) > 0 Then
-			If IsNumeric(sCutoff) = False Then
-				MsgBox(TL("The " & CStr(IIf(bLong, "long", "short")) & " filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-				' Exit Function leaves the Boolean result at its default of False.
+		Else
+			If lstFilterType.SelectedIndex > 0 Then Return True
+			' CInt rounds before the range test, so "100.4" becomes 100 and passes, while
+			' "100.6" becomes 101 and fails.
+			iCutOff = CInt(sCutoff)
+			If iCutOff < 0 Or iCutOff > 100 Then
+				MsgBox(TL("The " & CStr(IIf(bLong, "long", "short")) & " score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
 				Exit Function
-			Else
-				If lstFilterType.SelectedIndex > 0 Then Return True
-				' CInt rounds before the range test, so "100.4" becomes 100 and passes, while
-				' "100.6" becomes 101 and fails.
-				iCutOff = CInt(sCutoff)
-				If iCutOff < 0 Or iCutOff > 100 Then
-					MsgBox(TL("The " & CStr(IIf(bLong, "long", "short")) & " score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
-					Exit Function
-				End If
 			End If
 		End If
 		Return True

@@ -342,9 +342,6 @@ Friend Class frmBlockConsensusAnalysis
             ' only from the editor list.
             If Not bExistsMat Then
                 RemoveInputList(nInputList)
-                oConn.Close()
-                oConn.Dispose()
-                oConn = Nothing
                 Exit Sub
             End If
 
@@ -459,10 +456,6 @@ Friend Class frmBlockConsensusAnalysis
                 ' new input count.
                 InitStats()
                 ShowPlot()
-            Else
-                oConn.Close()
-                oConn.Dispose()
-                oConn = Nothing
             End If
         Catch exp As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sVBError)
             ZenveLor.modOTError.LogError(exp, Err.Number, Err.Description, exp.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sVBError, True)

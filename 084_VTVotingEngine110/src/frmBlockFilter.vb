@@ -1249,15 +1249,14 @@ Partial Friend Class frmBlockFilter
         If sOldScript Is Nothing Then sOldScript = ""
 
         If StrComp(sOldScript.Trim, sNewScript.Trim, CompareMethod.Text) <> 0 Then
+            mbReCompile = True
             ' Emptying the text removes that side's condition row instead of storing an empty
             ' expression.
             If sNewScript Is Nothing OrElse sNewScript.Trim.Length = 0 Then
                 ' delete condition
-                mbReCompile = True
                 DeleteCondition(bLong)
             Else
                 ' add a rule to the new condition or change existing one
-                mbReCompile = True
                 AddCondition(bLong, sNewScript)
             End If
         End If

@@ -503,9 +503,10 @@ Friend Class frmBlockGASignalsProbe
 
     End Sub
 
-    Private Function GeneIndex() As Integer
+    Private Function GeneBinsForm() As frmBlockGASignalsProbeBins
         ' Rows were added to mdtGenes in AIResults order, so the table position is the AIResults index.
-        Return mdtGenes.Rows.IndexOf(mdvGenes(CInt(Me.tdbChromosome.Bookmark)).Row)
+        Dim nGene As Integer = mdtGenes.Rows.IndexOf(mdvGenes(CInt(Me.tdbChromosome.Bookmark)).Row)
+        Return New frmBlockGASignalsProbeBins(moProbe.AIResults(nGene).SystemBased, moProbe.AIResults(nGene).BoolOperator, moProbe.AIResults(nGene).Bins)
     End Function
 
     Private Sub mnuGeneRanges_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuGeneRanges.Click
@@ -518,7 +519,7 @@ Friend Class frmBlockGASignalsProbe
 
             ' The grid Bookmark is mapped back to the order SetupChromosome added the rows, which
             ' is the AIResults order.
-            oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(GeneIndex()).SystemBased, moProbe.AIResults(GeneIndex()).BoolOperator, moProbe.AIResults(GeneIndex()).Bins)
+            oForm = GeneBinsForm()
 
             oForm.ShowDialog()
 
@@ -552,7 +553,7 @@ Friend Class frmBlockGASignalsProbe
                 tdbChromosome.SelectedRows.Add(tdbChromosome.RowContaining(oPoint.Y))
                 tdbChromosome.Bookmark = tdbChromosome.RowContaining(oPoint.Y)
 
-                oForm = New frmBlockGASignalsProbeBins(moProbe.AIResults(GeneIndex()).SystemBased, moProbe.AIResults(GeneIndex()).BoolOperator, moProbe.AIResults(GeneIndex()).Bins)
+                oForm = GeneBinsForm()
 
                 oForm.ShowDialog()
 

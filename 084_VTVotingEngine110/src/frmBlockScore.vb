@@ -899,70 +899,52 @@ Friend Class frmBlockScore
 
         ValidateInput = False
 
-        If Len(Trim(txtLongCutoff.Text)) = 0 Then
+        If Not IsNumeric(Trim(txtLongCutoff.Text)) Then
             MsgBox(TL("The long filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
             Exit Function
-        End If
-
-        If Len(Trim(txtLongCutoff.Text)) > 0 Then
-
-            If Not IsNumeric(Trim(txtLongCutoff.Text)) Then
-                MsgBox(TL("The long filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-                Exit Function
-            ElseIf Not IsNumeric(Trim(txtShortCutoff.Text)) Then
-                MsgBox(TL("The short filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-                Exit Function
-            Else
-                ' The Target filter has no 0–100 range. The tick multiplier is checked only when
-                ' extra targets are used, and it must be numeric and non-zero.
-                If lstFilterType.SelectedIndex = 1 Then
-                    If mbExtraTargets Then
-                        If Not IsNumeric(Trim(txtTickMultiplier.Text)) Then
-                            MsgBox(TL("The tick multiplier value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-                            Exit Function
-                        ElseIf CSng(Trim(txtTickMultiplier.Text)) = 0.0F Then
-                            MsgBox(TL("The tick multiplier cannot be zero!"), MsgBoxStyle.Exclamation)
-                            Exit Function
-                        End If
-                    End If
-                Else
-                    ' Converting to Integer rounds to the nearest even value. "100.4" passes as
-                    ' 100, "100.5" passes as 100, and "100.6" becomes 101 and fails.
-                    nValue = Trim(txtLongCutoff.Text)
-                    If nValue < 0 Or nValue > 100 Then
-                        MsgBox(TL("The long score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
+        ElseIf Not IsNumeric(Trim(txtShortCutoff.Text)) Then
+            MsgBox(TL("The short filter cutoff value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+            Exit Function
+        Else
+            ' The Target filter has no 0–100 range. The tick multiplier is checked only when
+            ' extra targets are used, and it must be numeric and non-zero.
+            If lstFilterType.SelectedIndex = 1 Then
+                If mbExtraTargets Then
+                    If Not IsNumeric(Trim(txtTickMultiplier.Text)) Then
+                        MsgBox(TL("The tick multiplier value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
                         Exit Function
-                    End If
-
-                    nValue = Trim(txtShortCutoff.Text)
-                    If nValue < 0 Or nValue > 100 Then
-                        MsgBox(TL("The short score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
+                    ElseIf CSng(Trim(txtTickMultiplier.Text)) = 0.0F Then
+                        MsgBox(TL("The tick multiplier cannot be zero!"), MsgBoxStyle.Exclamation)
                         Exit Function
                     End If
                 End If
-            End If
-
-        End If
-
-        If Len(Trim(txtIgnore.Text)) = 0 Then
-            MsgBox(TL("The sample validation value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-            Exit Function
-        End If
-
-        If Len(Trim(txtIgnore.Text)) > 0 Then
-
-            If Not IsNumeric(Trim(txtIgnore.Text)) Then
-                MsgBox(TL("The sample validation value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
-                Exit Function
             Else
-                nValue = Trim(txtIgnore.Text)
-                ' Inclusive range 0–49. The text is rounded to an Integer first, so "49.4" passes.
-                If nValue < 0 Or nValue > 49 Then
-                    MsgBox(TL("The sample validation value needs to be between 0 and 49!"), MsgBoxStyle.Exclamation)
+                ' Converting to Integer rounds to the nearest even value. "100.4" passes as
+                ' 100, "100.5" passes as 100, and "100.6" becomes 101 and fails.
+                nValue = Trim(txtLongCutoff.Text)
+                If nValue < 0 Or nValue > 100 Then
+                    MsgBox(TL("The long score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
+                    Exit Function
+                End If
+
+                nValue = Trim(txtShortCutoff.Text)
+                If nValue < 0 Or nValue > 100 Then
+                    MsgBox(TL("The short score cutoff value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation)
                     Exit Function
                 End If
             End If
+        End If
 
+        If Not IsNumeric(Trim(txtIgnore.Text)) Then
+            MsgBox(TL("The sample validation value needs to be a numeric value!"), MsgBoxStyle.Exclamation)
+            Exit Function
+        Else
+            nValue = Trim(txtIgnore.Text)
+            ' Inclusive range 0–49. The text is rounded to an Integer first, so "49.4" passes.
+            If nValue < 0 Or nValue > 49 Then
+                MsgBox(TL("The sample validation value needs to be between 0 and 49!"), MsgBoxStyle.Exclamation)
+                Exit Function
+            End If
         End If
 
         ValidateInput = True

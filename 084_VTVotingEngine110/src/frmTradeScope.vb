@@ -246,10 +246,6 @@ Friend Class frmTradeScope
                     Exit Sub
                 End If
 
-                'delete the file if it exists
-                If FileExists(sDestDB) Then System.IO.File.Delete(sDestDB)
-
-
                 If System.IO.File.Exists(sDestDB) Then
                     System.IO.File.Delete(sDestDB)
                 End If

@@ -69,6 +69,15 @@ Public Module modSDK
         IsDotNetPlugIn = sFile.ToUpper.EndsWith(".NSL.DLL")
     End Function
 
+    ''' <summary>
+    ''' Renames a plug-in of another version to .IncompatibleVersion, replacing a file of that name
+    ''' left by an earlier start.
+    ''' </summary>
+    Private Sub SetAsideIncompatible(ByVal sFile As String)
+        If IO.File.Exists(sFile & ".IncompatibleVersion") Then IO.File.Delete(sFile & ".IncompatibleVersion")
+        IO.File.Move(sFile, sFile & ".IncompatibleVersion")
+    End Sub
+
     Public Function Parameters2String(ByVal afParams() As Single) As String
 
         Dim sHeader As String = String.Empty
@@ -246,8 +255,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumIndicators)
                         End If
                     Else
-                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                        IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                        SetAsideIncompatible(sDir & sPath)
                     End If
                 End If
             End If
@@ -431,8 +439,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumStops)
                         End If
                     Else
-                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                        IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                        SetAsideIncompatible(sDir & sPath)
                     End If
                 End If
             End If
@@ -583,8 +590,7 @@ Public Module modSDK
                                 colPaths.Add(sPath, iNumSystems)
                             End If
                         Else
-                            If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                            IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                            SetAsideIncompatible(sDir & sPath)
                         End If
 
                     End If
@@ -938,8 +944,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumMeasurements)
                         End If
                     Else
-                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                        IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                        SetAsideIncompatible(sDir & sPath)
                     End If
                 End If
             End If
@@ -1062,8 +1067,7 @@ Public Module modSDK
                             colPaths.Add(sPath, iNumPrivoTra)
                         End If
                     Else
-                        If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                        IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                        SetAsideIncompatible(sDir & sPath)
                     End If
                 End If
             End If
@@ -1167,8 +1171,7 @@ Public Module modSDK
                         colPaths.Add(sPath, iNumStrategyBlocks)
                     End If
                 Else
-                    If IO.File.Exists(sDir & sPath & ".IncompatibleVersion") Then IO.File.Delete(sDir & sPath & ".IncompatibleVersion")
-                    IO.File.Move(sDir & sPath, sDir & sPath & ".IncompatibleVersion")
+                    SetAsideIncompatible(sDir & sPath)
                 End If
             End If
             sPath = Dir()
