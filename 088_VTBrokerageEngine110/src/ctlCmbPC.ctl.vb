@@ -568,7 +568,6 @@ Public Class ctlCmbPC
             nKeyCode = e.KeyCode
 
             If mbEditable = False AndAlso (nKeyCode = System.Windows.Forms.Keys.Delete Or nKeyCode = System.Windows.Forms.Keys.Back) Then
-                nKeyCode = 0
                 e.Handled = True
                 e.SuppressKeyPress = True
             End If

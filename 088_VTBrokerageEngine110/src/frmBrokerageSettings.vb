@@ -170,7 +170,6 @@ Friend Class frmBrokerageSettings
         Dim sPrimaryExchange As String
         Dim sDefaultCurrency As String
         Dim frmBrokerUpdate As frmBrokerUpdate
-        Dim oBrokerageIni As VelnoMex.CIni
 
         Try
 
@@ -198,12 +197,7 @@ Friend Class frmBrokerageSettings
             sDefaultCurrency = CStr(mdvBrokers(nBroker).Item("Defaultcurrency"))
 
 
-            Call LoadOAuthTokens(sBroker, sName, sConsumerKey, sConsumerSecret, sOAuthToken, sOAuthTokenSecret)
-            If String.Compare(sBroker, "DalveDex", True) = 0 Then
-                oBrokerageIni = New VelnoMex.CIni(VelnoMex.CDBUtils.BrokerageDBPath, sBroker)
-                bPreviewOrders = CBool(oBrokerageIni.LoadData(sName, "PreviewOrders", "False"))
-                oBrokerageIni.Dispose()
-            End If
+            Call LoadOAuthTokens(sBroker, sName, sConsumerKey, sConsumerSecret, sOAuthToken, sOAuthTokenSecret, bPreviewOrders)
 
             Call frmBrokerUpdate.Initialize(sBroker, sName, Me.mcolBrokers.Client(sBroker).UsesSeperateHost, Me.mcolBrokers.Client(sBroker).UsesForexTranslation, sUserID, sPassword, sHost, iPort, nClient, iConnectTimeoutSeconds, sConsumerKey, sConsumerSecret, sOAuthToken, sOAuthTokenSecret, bPreviewOrders, nMaxLeverage, sForexSpotSymbol, sForexContributor, Me.mcolForexSpotCodes, Me.mcolForexContributors, Me.mdtBrokers, sPrimaryExchange, sDefaultCurrency)
 
@@ -244,12 +238,9 @@ Friend Class frmBrokerageSettings
         Dim sMessage As String
         Dim nSelectedRow As Integer
         Dim sName As String
-        Dim frmStrategyUpdate As frmBrokerUpdate
 
         Try
 
-
-            frmStrategyUpdate = New frmBrokerUpdate
 
             If Me.tdbBrokers.SelectedRows.Count <= 0 Then
                 MsgBox(TL("Please select a row before trying to remove a broker entry."), vbInformation, TL("No Selection"))
@@ -270,8 +261,6 @@ Friend Class frmBrokerageSettings
             ZenveLor.modOTError.LogError(exc, Err.Number,
                                 Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, True)
 
-        Finally
-            If frmStrategyUpdate IsNot Nothing Then frmStrategyUpdate.Dispose()
         End Try
     End Sub
 
@@ -552,7 +541,7 @@ Friend Class frmBrokerageSettings
         End If
     End Sub
 
-    Private Sub LoadOAuthTokens(ByVal sBroker As String, ByVal sName As String, ByRef sConsumerKey As String, ByRef sConsumerSecret As String, ByRef sOAuthToken As String, ByRef sOAuthTokenSecret As String)
+    Private Sub LoadOAuthTokens(ByVal sBroker As String, ByVal sName As String, ByRef sConsumerKey As String, ByRef sConsumerSecret As String, ByRef sOAuthToken As String, ByRef sOAuthTokenSecret As String, Optional ByRef bPreviewOrders As Boolean = False)
 
         Dim oBrokerageIni As VelnoMex.CIni
 
@@ -567,6 +556,7 @@ Friend Class frmBrokerageSettings
             If sOAuthToken.Length > 0 Then sOAuthToken = VelnoMex.modCommGlobal.DecryptTripleDES(Convert.FromBase64String(sOAuthToken))
             sOAuthTokenSecret = oBrokerageIni.LoadData(sName, "OAuthTokenSecret", "")
             If sOAuthTokenSecret.Length > 0 Then sOAuthTokenSecret = VelnoMex.modCommGlobal.DecryptTripleDES(Convert.FromBase64String(sOAuthTokenSecret))
+            bPreviewOrders = CBool(oBrokerageIni.LoadData(sName, "PreviewOrders", "False"))
 
             oBrokerageIni.Dispose()
         End If

@@ -42,7 +42,6 @@ Partial Module modDBUpdates
         Dim colOpenPositions As List(Of IPosition)
         Dim colAccountNumbers As List(Of String)
         Dim nIndex As Integer
-        Dim oPosition As IPosition
         Dim oAccount As IAccount
 
         If (bHistorical) Then
@@ -90,21 +89,17 @@ Partial Module modDBUpdates
             ' the rest are left as they are.
             If (bHistorical) Then
                 For nIndex = 0 To colHistPositions.Count - 1
-                    oPosition = colHistPositions(nIndex)
-                    For Each oAccount In colAccounts.Accounts
-                        If (oAccount.AccountNumber = colAccountNumbers(nIndex)) Then
-                            Call UpdateHistoricalPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
-                        End If
-                    Next
+                    oAccount = colAccounts(colAccountNumbers(nIndex))
+                    If (oAccount IsNot Nothing) Then
+                        Call UpdateHistoricalPosition4A(colHistPositions(nIndex), oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                    End If
                 Next
             Else
                 For nIndex = 0 To colOpenPositions.Count - 1
-                    oPosition = colOpenPositions(nIndex)
-                    For Each oAccount In colAccounts.Accounts
-                        If (oAccount.AccountNumber = colAccountNumbers(nIndex)) Then
-                            Call UpdateOpenPosition4A(oPosition, oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
-                        End If
-                    Next
+                    oAccount = colAccounts(colAccountNumbers(nIndex))
+                    If (oAccount IsNot Nothing) Then
+                        Call UpdateOpenPosition4A(colOpenPositions(nIndex), oAccount, sTableName, sBroker, oDatabase, nCommissionType, dEntryCommission, dExitCommission, dSlippage)
+                    End If
                 Next
             End If
         End If
