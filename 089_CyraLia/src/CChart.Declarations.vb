@@ -563,8 +563,10 @@ Public Partial Class CChart
         ' Only the horizontal extent is used and every dash is drawn at fY1. Example: a span of 10
         ' with a dash length of 1 gives 10 slots and draws slots 1, 3, 5, 7 and 9.
         nDashes = CInt(Math.Abs(fX2 - fX1) / fDashLen)
+        ' The dashes run from fX1 towards fX2, leftwards when fX2 is the smaller.
+        If fX2 < fX1 Then fDashLen = -fDashLen
         For i = 1 To nDashes Step 2
-            moPicture.Line(0, fX1 + Math.Sign(fX2 - fX1) * fDashLen * (i - 1), fY1, fX1 + Math.Sign(fX2 - fX1) * fDashLen * i, fY1, lLineColor)
+            moPicture.Line(0, fX1 + fDashLen * (i - 1), fY1, fX1 + fDashLen * i, fY1, lLineColor)
             ' lNumLines is added to, not reset, so the caller's running count is kept.
             lNumLines = lNumLines + 1
         Next i

@@ -81,7 +81,7 @@ Public Class CEasySetup
                 ' Both lists are in ordinal order, so columns are compared by position, ordinal first.
                 oThatCol = oSetup.Columns(nIndex)
                 nIndex += 1
-                nCompare = oThisCol.Ordinal.CompareTo(DirectCast(oThatCol, CEasySetupColumn).Ordinal)
+                nCompare = oThisCol.Ordinal.CompareTo(oThatCol.Ordinal)
                 If nCompare = 0 Then nCompare = oThisCol.CompareTo(oThatCol)
                 If nCompare <> 0 Then
                     CompareTo = nCompare

@@ -24,7 +24,6 @@ Public Class frmDataSettings
     Private mbOmniDataEOD As Boolean
     Private mbOmniData As Boolean
     Private mbOldServiceOmniEOD As Boolean
-    Private Const OMNIDATAEOD As String = "_BatchDownload"
     Private Const INI_SECT_DATA As String = "Data Settings"
     Private msOldService As String
 
@@ -153,12 +152,6 @@ Public Class frmDataSettings
             chkDownloadEOD.Text = TL("&Automatically download data every")
         End If
     End Sub
-
-    Private Function IsBatchDownload() As Boolean
-        Dim sService As String = goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService", "")
-        Dim bEOD As Boolean = If(StrComp(sService, "omniData", vbTextCompare) = 0, goGlobals.goIni.LoadData(INI_SECT_DATA, "RTService" & OMNIDATAEOD, True), False)
-        Return bEOD
-    End Function
 
     ''+
     ' Function     : cmdOK

@@ -46,13 +46,12 @@ Imports ZenveLor.modLocalize
 	
 	Private Sub frmForexContract_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		Dim sProcName As String = ""
-		Dim oOpenDB As CADOConnection = Nothing
+		Dim oDBUtil As CADOConnection = Nothing
 		Dim oReader As OleDbDataReader = Nothing
 		
 		Try
-			Dim oDBUtil As New CADOConnection(CADOConnection.FormatDSNJET(AppPath & "\Dlls\Vendors.otd"))
+			oDBUtil = New CADOConnection(CADOConnection.FormatDSNJET(AppPath & "\Dlls\Vendors.otd"))
 			oDBUtil.Open()
-			oOpenDB = oDBUtil
 
 			With cmbSpotForwardRate
 				' The empty-code entry must stay at index 0. It is the default when nothing is
@@ -99,14 +98,11 @@ Imports ZenveLor.modLocalize
 				If .SelectedIndex < 0 Then .SelectedIndex = 0
 			End With
 
-
-			oDBUtil.Close()
-			oOpenDB = Nothing
 		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 		Finally
 			If oReader IsNot Nothing AndAlso Not oReader.IsClosed Then oReader.Close()
-			If oOpenDB IsNot Nothing Then oOpenDB.Close()
+			If oDBUtil IsNot Nothing Then oDBUtil.Close()
 		End Try
     End Sub
 

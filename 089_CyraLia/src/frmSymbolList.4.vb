@@ -77,7 +77,7 @@ Partial Public Class frmSymbolList
                     ' The commodity form is in commodity mode only for tCommodity, not for scrip
                     ' commodities.
                     mfrmCommodity.Commodity = TIIf(mnDisplayType = enuSymbolType.enuSymbolTypeCommodity, True, False)
-                    bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType)
+                    bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType, otlSource.ListIndex)
 
                     mfrmCommodity.InitForm(tCommodity)
 
@@ -95,13 +95,13 @@ Partial Public Class frmSymbolList
 
     End Sub
 
-    Private Function GetCommodityFromSourceList(ByRef tCommodity As Commodity, ByVal nType As enuSymbolType) As Boolean
+    Private Function GetCommodityFromSourceList(ByRef tCommodity As Commodity, ByVal nType As enuSymbolType, ByVal nRow As Short) As Boolean
 
         Dim sSymbol As String
         Dim nIndent As Short
 
-        sSymbol = otlSource.get_List(otlSource.ListIndex)
-        nIndent = otlSource.get_Indent(otlSource.ListIndex)
+        sSymbol = otlSource.get_List(nRow)
+        nIndent = otlSource.get_Indent(nRow)
         If nIndent = 2 Then
             ' Indent-2 rows hold the symbol before the first tab; a row without a tab makes
             ' Substring throw.
@@ -300,7 +300,7 @@ Partial Public Class frmSymbolList
                     End If
                     RemoveSymbolFromControl()
                 Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeCommodity
-                    bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType)
+                    bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType, otlSource.ListIndex)
                     If bOK Then
                         RemoveSymbolFromListDB(tCommodity.tSymbol.sSymbol)
                     End If
@@ -460,7 +460,6 @@ Partial Public Class frmSymbolList
         Dim sCompany As String
         Dim sBaseSymbol As String
         Dim bOK As Boolean
-        Dim sSymbol As String
 
         Dim nIndent, nIndexPos, nParentIndent As Short
 
@@ -471,11 +470,7 @@ Partial Public Class frmSymbolList
         nOldStartDate = dContract
         Do
 
-            sSymbol = moOutline.get_List(nIndexPos)
-            If nIndent = 2 Then
-                sSymbol = sSymbol.Substring(0, sSymbol.IndexOf(vbTab)).Trim
-            End If
-            bOK = GetCommodityFromDB(sSymbol, tCommodity, mnDisplayType, False)
+            bOK = GetCommodityFromSourceList(tCommodity, mnDisplayType, nIndexPos)
 
             If bOK Then
                 With tCommodity

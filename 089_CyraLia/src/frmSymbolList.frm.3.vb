@@ -650,8 +650,6 @@ Partial Public Class frmSymbolList
                 oOutline.Indent(CShort(oOutline.ListCount - 1)) = 2
                 oRs.MoveNext()
             Loop
-            oRs.Close()
-            oRs = Nothing
 
             'List open
             If lNumNVIndustries = 1 AndAlso lNumSymbols < 1000 AndAlso Not bIsOneGroup Then
@@ -664,18 +662,12 @@ Partial Public Class frmSymbolList
                 oOutline.ListIndex = 0
             End If
 
-            ' The profile database is shared through goGlobals.gdbProfile and must stay open. Only
-            ' a database opened here is closed.
-            If StrComp(msProfilePath, sPath, vbTextCompare) <> 0 Then
-                oDB.Close()
-            End If
-
-            oDB = Nothing
-
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
             If oRs IsNot Nothing Then oRs.Close()
+            ' The profile database is shared through goGlobals.gdbProfile and must stay open. Only
+            ' a database opened here is closed.
             If oDB IsNot Nothing AndAlso StrComp(msProfilePath, sPath, vbTextCompare) <> 0 Then oDB.Close()
             goMouse.Done()
         End Try
