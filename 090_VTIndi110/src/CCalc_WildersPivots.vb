@@ -620,9 +620,9 @@ Public NotInheritable Class CCalc_WildersPivots
             ' runs that stopped early, or arrays cleared by Dispose. Bar 0 is never valid.
             If manPivotType Is Nothing OrElse nRec <= 0 OrElse nRec > manPivotType.Length - 1 OrElse manPivotType(nRec) = 0 Then
                 WildersPivotData = False
-            ElseIf manHighBar Is Nothing OrElse nRec <= 0 OrElse nRec > manHighBar.Length - 1 Then
+            ElseIf manHighBar Is Nothing OrElse nRec > manHighBar.Length - 1 Then
                 WildersPivotData = False
-            ElseIf manLowBar Is Nothing OrElse nRec <= 0 OrElse nRec > manLowBar.Length - 1 Then
+            ElseIf manLowBar Is Nothing OrElse nRec > manLowBar.Length - 1 Then
                 WildersPivotData = False
             ElseIf manHighBar(nRec) Is Nothing OrElse manLowBar(nRec) Is Nothing Then
                 WildersPivotData = False

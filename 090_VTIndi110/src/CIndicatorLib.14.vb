@@ -340,28 +340,6 @@ Partial Public Class CIndicatorLib
 
     End Function
 
-    '*************************************************************************************************
-    ' This function finds the beginning of the next move in the "move" array.
-    '*************************************************************************************************
-    Private Shared Function FindNextMove(ByVal afMoves() As Single, ByVal nIndex As Integer) As Single
-        ' Returns the index, not the value, of the last element in the run containing nIndex.
-        ' Example: [4, 4, 6] with nIndex 0 returns 1. A run reaching the end returns the last
-        ' index.
-        Dim nIndexPosition As Integer
-
-        For nIndexPosition = nIndex To afMoves.Length - 2
-            'This new move will cause the problem.
-            If afMoves(nIndexPosition) <> afMoves(nIndexPosition + 1) Then
-                'Return this value.
-                Return nIndexPosition
-            End If
-        Next
-
-        'Otherwise return the last value.
-        Return afMoves.Length - 1
-
-    End Function
-
     ' *************************************************************************
     ' Abstract : GetStartIndex must be called by every function that uses the
     '            privious value array as anything other than an input data 

@@ -845,12 +845,9 @@ Public NotInheritable Class CCOTIndex
                             fValue = afLong(nIdx) - afShort(nIdx) - afChangeOI(nIdx)
                             fRangeLo = Math.Min(fRangeLo, fValue) : fRangeHi = Math.Max(fRangeHi, fValue)
                         Next
-                        ' Throw in today's value for good measure
-                        fRangeLo = Math.Min(fRangeLo, fCOI) : fRangeHi = Math.Max(fRangeHi, fCOI)
-                    Else
-                        fRangeLo = Math.Min(fRangeLo, fCOI) : fRangeHi = Math.Max(fRangeHi, fCOI)
-
                     End If
+                    ' Throw in today's value for good measure
+                    fRangeLo = Math.Min(fRangeLo, fCOI) : fRangeHi = Math.Max(fRangeHi, fCOI)
 
                 End If
 
