@@ -161,15 +161,14 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
           ' The list starts fresh for each group. An empty file leaves it empty. The result of
           ' LoadCorrections is not checked here.
           oCurCorrections = New SortedList()
+          ' LoadCorrections sets this flag from the file it reads. It is reset for every
+          ' group, so an empty file keeps the caller's format.
           bCurDateFormat = False
           If (oCurFile.Length > 0) Then
             ReDim sCorrData(oCurFile.Length - 1)
             oCurFile.Read(sCorrData, 0, sCorrData.Length)
             CorrStore = New MemoryStream(sCorrData)
             Try
-              ' LoadCorrections sets this flag from the file it reads. It is reset for every
-              ' group, so an empty file keeps the caller's format.
-              bCurDateFormat = False
               LoadCorrections(CorrStore, sCurCorFile, sCountry, eCurSymbolType, bCurDateFormat, oCurCorrections)
             Finally
               CorrStore.Close()

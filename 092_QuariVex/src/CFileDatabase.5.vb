@@ -64,6 +64,16 @@ Partial Public Class CFileDatabase
 	
 	Public Overloads Function LoadHistory(ByVal tSymbol As TypeSymbol, ByVal sFileName As String, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
 		
+		If Not LoadUnadjustedHistory(tSymbol, sFileName, atBars, nNumBars) Then Return False
+		If mbSplitsAdjustment Then ApplySplits(tSymbol, atBars, nNumBars)
+		If mbDividendAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
+		Return True
+		
+	End Function
+	
+	''' <summary>The bars as stored, without the split and dividend adjustments LoadHistory applies.</summary>
+	Private Function LoadUnadjustedHistory(ByVal tSymbol As TypeSymbol, ByVal sFileName As String, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
+		
         Dim oMemStream As System.IO.FileStream = Nothing
 		
 		' Outputs are reset first, so every False return leaves an empty array and 0 bars.
@@ -82,13 +92,7 @@ Partial Public Class CFileDatabase
 
         Try
 
-            If LoadHistory(oMemStream, tSymbol, sFileName, atBars, nNumBars) Then
-                If mbSplitsAdjustment Then ApplySplits(tSymbol, atBars, nNumBars)
-                If mbDividendAdjustment Then ApplyDividends(tSymbol, atBars, nNumBars)
-                Return True
-            Else
-                Return False
-            End If
+            Return LoadHistory(oMemStream, tSymbol, sFileName, atBars, nNumBars)
         Finally
             CloseFile(oMemStream, False)
         End Try
@@ -440,7 +444,7 @@ Partial Public Class CFileDatabase
 		If Not DirectoryExists(sDir) Then MkDir(sDir)
 		' With no readable history the new bars are saved as given, so they must already be in
 		' ascending date order.
-		If Not LoadUnadjustedHistory(tSymbol, atCurrentBars, nNumCurrentBars) Then
+		If Not LoadUnadjustedHistory(tSymbol, GetHistoryFileName(tSymbol), atCurrentBars, nNumCurrentBars) Then
 			SaveHistory(tSymbol, atBars, nNumBars, False)
 			bDirty = True
 		Else
@@ -500,7 +504,7 @@ Partial Public Class CFileDatabase
 		Dim i As Integer
 		
 		
-		If Not LoadUnadjustedHistory(tSymbol, atBars, nNumBars) Then Exit Sub
+		If Not LoadUnadjustedHistory(tSymbol, GetHistoryFileName(tSymbol), atBars, nNumBars) Then Exit Sub
 		nIndex1 = System.Array.BinarySearch(atBars, dStartDate)
 		If nIndex1 < 0 Then
             nIndex1 = Not nIndex1
@@ -535,22 +539,6 @@ Partial Public Class CFileDatabase
         End If
 		
 	End Sub
-	
-	Private Function LoadUnadjustedHistory(ByVal tSymbol As TypeSymbol, ByRef atBars() As TypeBar, ByRef nNumBars As Integer) As Boolean
-		
-		' The bars as stored, without the split and dividend adjustments LoadHistory applies.
-		Dim sFileName As String = GetHistoryFileName(tSymbol)
-		Dim oStream As System.IO.FileStream
-		
-		If Not File.Exists(sFileName) Then Return False
-		oStream = OpenFile(sFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read, False, LOCK_TIMEOUT)
-		Try
-			Return LoadHistory(oStream, tSymbol, sFileName, atBars, nNumBars)
-		Finally
-			CloseFile(oStream, False)
-		End Try
-		
-	End Function
 	
 	Public Sub DeleteSymbol(ByVal tSymbol As TypeSymbol)
 		
