@@ -34,11 +34,7 @@ Public Class BlockTests
         oConfirm.UniqueID = "Confirm"
         oConfirm.LoadSettings(sStrategy, "", "", "")
 
-        Dim aafBars(9)() As Single
-        For i As Integer = 0 To 9
-            aafBars(i) = New Single() {100 + i, 101 + i, 99 + i, 100 + i}
-        Next
-        Dim oDP As New CMadeSymbol(aafBars)
+        Dim oDP As CMadeSymbol = StrategyTests.MadeStock()
         Dim oSignals As CVotingSignalsBase = New CVotingSignals("Confirm", True, False, False, 6)
         oSignals.ChildSignals(0) = LongsOn("Main", 5)
         For n As Integer = 1 To 5

@@ -209,27 +209,15 @@ Public Class FormsTests
         oLib.InitError(msDir, "VotingEngine.log")
         oLib.Initialize()
         modSDK.InitializeStops(msDir, New SortedList)
-        Dim aafBars(9)() As Single
-        For i As Integer = 0 To 9
-            aafBars(i) = New Single() {100 + i, 101 + i, 99 + i, 100 + i}
-        Next
         Dim oSignal As New CSignalWithStops
-        oSignal.Initialize(MadeObject(Of IOTPicture).Make(), Nothing, New CMadeSymbol(aafBars))
+        oSignal.Initialize(MadeObject(Of IOTPicture).Make(), Nothing, StrategyTests.MadeStock())
 
         Dim bShown As Boolean
-        Dim oTimer As New Timer() With {.Interval = 100}
-        AddHandler oTimer.Tick, Sub()
-                                    For Each oForm As Form In Application.OpenForms
-                                        If oForm.Visible AndAlso TypeOf oForm Is frmSignalWithStopsSettings Then
-                                            bShown = True
-                                            oForm.Close()
-                                            Exit Sub
-                                        End If
-                                    Next
-                                End Sub
-        oTimer.Start()
+        WhenShown("frmSignalWithStopsSettings", Sub(oForm)
+                                                     bShown = True
+                                                     oForm.Close()
+                                                 End Sub)
         oSignal.DoSettings(Nothing)
-        oTimer.Stop()
         Assert.True(bShown, ErrorLog())
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub

@@ -9,7 +9,7 @@ Public Class StrategyTests
     ''' <summary>
     ''' Ten daily bars of the made stock MADE: bars 3 and 5 close above their open, bar 8 below.
     ''' </summary>
-    Private Shared Function MadeStock() As CMadeSymbol
+    Friend Shared Function MadeStock() As CMadeSymbol
         Dim aafBars(9)() As Single
         For i As Integer = 0 To 9
             Dim fOpen As Single = 100 + i
