@@ -329,7 +329,7 @@ Public Class CFundamentalScans
 
         Try
             ' An empty list returns 0 and leaves the caller's arrays unchanged.
-            If maIndSubGroupID Is Nothing Or maIndSubGroupID.Count < 1 Then _
+            If maIndSubGroupID Is Nothing OrElse maIndSubGroupID.Count < 1 Then _
                     Return 0
 
             ' The output arrays get Count + 1 elements to match the extra slot in the name array.
@@ -354,7 +354,7 @@ Public Class CFundamentalScans
 
 
         Try
-            If maIndGroupID Is Nothing Or maIndGroupID.Count < 1 Then _
+            If maIndGroupID Is Nothing OrElse maIndGroupID.Count < 1 Then _
                     Return 0
 
             ReDim Preserve anGroupIDs(maIndGroupID.Count)
@@ -376,7 +376,7 @@ Public Class CFundamentalScans
         Dim sLastMethod As String = ""
 
         Try
-            If maIndSectorID Is Nothing Or maIndSectorID.Count < 1 Then _
+            If maIndSectorID Is Nothing OrElse maIndSectorID.Count < 1 Then _
                     Return 0
 
             ReDim Preserve anSectorIDs(maIndSectorID.Count)
@@ -566,10 +566,10 @@ Public Class CFundamentalScans
                     Else
                         rFields = .GetDataReader("SELECT [" & tField.sAbbreviation & "] FROM SYMBOLS " & sWhere & " ORDER BY [" & tField.sAbbreviation & "] ASC")
 
-                        ' A point is stored every nGroup rows of the ascending values, so about
-                        ' 100 steps span the list. For 250 rows nGroup is 2 and points are stored
-                        ' at rows 0, 2, ... 200, which fills all 101 slots of adPoints. Fewer than
-                        ' 100 rows gives nGroup 0 and no points.
+                        ' Point i is stored once i percent of the ascending values are read, so
+                        ' the 101 points span the list: for 250 rows, point 1 is row 2, point 50
+                        ' row 124 and point 100 row 249. Fewer than 100 rows gives nGroup 0 and
+                        ' no points.
                         nGroup = nTotRows \ 100
 
                         If nGroup = 0 Then
@@ -585,7 +585,7 @@ Public Class CFundamentalScans
                                 ' row 0, holds only the starting zero of dValue. The limit of 101
                                 ' keeps i inside adPoints(0 To 100).
                                 If i < 101 Then
-                                    If nAdded Mod nGroup = 0 Then
+                                    If nAdded * 100 >= i * nTotRows Then
                                         adPoints(i) = dValue
                                         i = i + 1
                                     End If
@@ -595,12 +595,11 @@ Public Class CFundamentalScans
                                 If dValue > dMax Then dMax = dValue
                                 nAdded = nAdded + 1
                             End While
-                            ' Stores the final value when the row count is an exact multiple of
-                            ' nGroup. With exactly 100 rows nGroup is 1, the loop stores 100
-                            ' points, and this adds the 101st.
+                            ' Stores the final value, the 101st point: the loop stores the first
+                            ' 100.
                             If i < 101 Then
                                 If nAdded > 0 Then
-                                    If nAdded Mod nGroup = 0 Then
+                                    If nAdded * 100 >= i * nTotRows Then
                                         adPoints(i) = dValue
                                         i = i + 1
                                     End If
