@@ -361,6 +361,7 @@ Public Class CMarketScansManager
             ' write lock.
             If oMSMutex.WaitOne(10000) = False Then
                 Log("MarketScans manager -> update MarketScans lists: mutex wait timeout.")
+                oMSMutex.Close()
                 Return
             End If
 
@@ -373,6 +374,7 @@ Public Class CMarketScansManager
 
             Finally
                 oMSMutex.ReleaseMutex()
+                oMSMutex.Close()
             End Try
 
             ' This holds the lists from the freshly loaded folders, keyed by ListID. If a
@@ -450,12 +452,15 @@ Public Class CMarketScansManager
         ' Each tick runs every 2 ms on a pool thread, so a tick that starts while the previous
         ' one is still working returns at once. Overlapping ticks are dropped, not queued.
         Static bRunning As Boolean
+        Static oRunningLock As New Object
 
-        If bRunning = True Then
-            Return
-        End If
+        SyncLock oRunningLock
+            If bRunning = True Then
+                Return
+            End If
 
-        bRunning = True
+            bRunning = True
+        End SyncLock
 
         Try
             Dim nCount As Integer
@@ -604,6 +609,7 @@ Public Class CMarketScansManager
             Dim oScansList As CSymbolList
 
             oScannerLists = GetLists(False)
+            If oScannerLists Is Nothing Then oScannerLists = New CSymbolListFolderCollection()
             nScanCount = 0
 
             ' This starts with 21 slots (indices 0 to 20). When full it grows to nScanCount +
