@@ -11,6 +11,7 @@ Imports System.Threading
 ''' </summary>
 Public Class COmniDataConnectionPool
     Private Shared moInstance As COmniDataConnectionPool
+    Private Shared ReadOnly moInstanceLock As New Object()
 
     Private mnMaxConnections As Integer
     Private moListConnections As New List(Of COmniDataConnection)(16)
@@ -35,11 +36,13 @@ Public Class COmniDataConnectionPool
 
                 ' Created on first access. The cap comes from MaxServerConnections in
                 ' VTWeb.INI, with "8" passed as the default.
-                If moInstance Is Nothing Then
-                    moInstance = New COmniDataConnectionPool
-                    moInstance.Initialize(StringToIntegerUS(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.INI", "OptionData", "MaxServerConnections", "8")))
-                End If
-                Instance = moInstance
+                SyncLock moInstanceLock
+                    If moInstance Is Nothing Then
+                        moInstance = New COmniDataConnectionPool
+                        moInstance.Initialize(StringToIntegerUS(CIni.LoadStringFromIni(AppPath() & "\Database\VTWeb.INI", "OptionData", "MaxServerConnections", "8")))
+                    End If
+                    Instance = moInstance
+                End SyncLock
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), lsError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsError, False)
             End Try
