@@ -331,7 +331,7 @@ Public MustInherit Class COmniDatabase
             ' The bar count comes from the byte length, not from a count in the header. For
             ' example, a 64-byte header and 24-byte bars in a 304-byte stream give (304 - 64)
             ' / 24 = 10 bars.
-            nNumBarsToLoad = (oStream.Length - tHeader.nSize) / TypeBar.Size(tHeader.nPriceType)
+            nNumBarsToLoad = (oStream.Length - tHeader.nSize) \ TypeBar.Size(tHeader.nPriceType)
             LoadHistory(oReader, nNumBarsToLoad, tHeader.nPriceType, atBars, nNumBars)
             oReader.Close()
         Catch e As Exception
@@ -458,6 +458,7 @@ Public MustInherit Class COmniDatabase
         sExceptColumns = sExceptColumns.ToUpper
         ' The version line and column spec are written only while the underlying stream is
         ' still empty, so only the first record of a new file carries the header.
+        oWriter.Flush()
         If oWriter.BaseStream.Length = 0 Then
             'Write header
             oWriter.WriteLine("Version=2005.1")
@@ -531,6 +532,7 @@ Public MustInherit Class COmniDatabase
 
         ' A rename line has no column header of its own, so it may only be added to a file
         ' that already holds data.
+        oWriter.Flush()
         If oWriter.BaseStream.Length = 0 Then
             Throw New ApplicationException("SaveCorporateActionsRecord: Unexpected rename operation")
         End If
@@ -645,6 +647,8 @@ Public MustInherit Class COmniDatabase
                 sData = NumericToUS(CType(oField, Decimal))
             Case oField.GetType.Equals(GetType(System.DBNull))
                 ' an empty field is written
+            Case oField.GetType.Equals(GetType(System.Double))
+                sData = NumericToUS(CType(oField, Double))
             Case Else
                 Throw New ApplicationException(TL("Data type not handled[%1]", CStr(oField)))
         End Select
@@ -673,8 +677,7 @@ Public MustInherit Class COmniDatabase
             StringToBinary(asColumnNames(nIndex).ToString, oBinWriter)
             ' The tag is chosen from the type of the value in drRow, not from the column's
             ' declared type, so a DBNull value falls back to the SQL type name in
-            ' asColumnTypes. Types not listed, such as Decimal or Double, write only the name
-            ' with no tag.
+            ' asColumnTypes. Decimal and Double take the same tags as in SaveHeaderData.
             Select Case True
                 Case drRow.Item(dcColumn).GetType.Equals(GetType(System.Boolean))
                     StringToBinary(":B:", oBinWriter)
@@ -691,6 +694,10 @@ Public MustInherit Class COmniDatabase
                     StringToBinary(":I:", oBinWriter)
                 Case drRow.Item(dcColumn).GetType.Equals(GetType(System.Single))
                     StringToBinary(":F:", oBinWriter)
+                Case drRow.Item(dcColumn).GetType.Equals(GetType(System.Decimal))
+                    StringToBinary(":F:", oBinWriter)
+                Case drRow.Item(dcColumn).GetType.Equals(GetType(System.Double))
+                    StringToBinary(":N:", oBinWriter)
                 Case drRow.Item(dcColumn).GetType.Equals(GetType(System.DBNull))
                     If asColumnTypes(nIndex).CompareTo("bigint") = 0 Then
                         StringToBinary(":L:", oBinWriter)
@@ -764,6 +771,8 @@ Public MustInherit Class COmniDatabase
                 sData = NumericToUS(CType(oField, Decimal))
             Case oField.GetType.Equals(GetType(System.DBNull))
                 ' an empty field is written
+            Case oField.GetType.Equals(GetType(System.Double))
+                sData = NumericToUS(CType(oField, Double))
             Case Else
                 Throw New ApplicationException(String.Format("Data type not handled:"))
         End Select
