@@ -556,7 +556,7 @@ Public Class COneHistoryFile
 
             Dim nIndex As Integer, nStartBar As Integer
 
-            nIndex = Array.BinarySearch(Of DateTime)(madDate, dEndDate)
+            nIndex = Array.BinarySearch(Of DateTime)(madDate, 0, mnNumBars, dEndDate)
             If nIndex < 0 Then
 
                 nIndex = Not nIndex
@@ -730,7 +730,7 @@ Public Class COneHistoryFile
 
             If mnNumBars = 0 Then Exit Function
 
-            nIndex = Array.BinarySearch(Of DateTime)(madDate, tBar.dDate)
+            nIndex = Array.BinarySearch(Of DateTime)(madDate, 0, mnNumBars, tBar.dDate)
             If nIndex < 0 Then Exit Function
 
             If ComparePrices(mafOpen(nIndex), tBar.tQuote.fOpen) OrElse _
@@ -941,6 +941,7 @@ Public Class COneHistoryFile
         End Get
         Set(ByVal Value As Integer)
             mnMaxNumBars = Value
+            ReDim mafOpenInt(2 * mnMaxNumBars)
             CheckFileHeader()
         End Set
     End Property
@@ -1226,6 +1227,7 @@ Public Class COneHistoryFile
             If nNumBarsOrig > 0 Then
                 CIni.SaveStringToIni(gsDalrizaINI, "OmniScan", "NumBarsCached", Format(nNumBarsOrig))
                 mnMaxNumBars = nNumBarsOrig
+                ReDim mafOpenInt(2 * mnMaxNumBars)
             End If
 
         Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
@@ -1847,6 +1849,11 @@ Public Class COneHistoryFile
         Try
 
             CheckFile()
+
+            If mListData Is Nothing Then
+                nNumSymbols = 0
+                Return False
+            End If
 
             nNumSymbols = mListData.Count
             ReDim atSymbols(nNumSymbols - 1)
@@ -2825,7 +2832,7 @@ AddSymbol:
                     ' ScanForSplit reports a split in either direction there, the symbol is
                     ' reloaded from goDBCD. If the old last date is no longer in the series,
                     ' no check is made.
-                    nIndex2 = Array.BinarySearch(oSymbol.madDate, dLastDate)
+                    nIndex2 = Array.BinarySearch(oSymbol.madDate, 0, oSymbol.mnNumBars, dLastDate)
                     If nIndex2 >= 0 AndAlso nIndex2 + 1 < oSymbol.mnNumBars Then
 
                         atBars(0).dDate = oSymbol.madDate(nIndex2)
