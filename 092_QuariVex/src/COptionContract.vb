@@ -590,6 +590,11 @@ Public Class COptionContract
 			' Each load replaces the contract object. Call or put, expiration and strike come
 			' only from parsing the symbol; there are no separate attributes for them.
 			moContract = New COption
+			mafHistInterest = Nothing
+			mafHistIV = Nothing
+			mafHistDelta = Nothing
+			mafHistGamma = Nothing
+			mafHistTheta = Nothing
 			moContract.Symbol = GetXMLValue(xmlNode, "@Symbol")
 
 			' If the symbol does not parse, False is returned. The quote fields keep their
