@@ -8,7 +8,7 @@ Imports VelnoMex
 ''' Holds one optionable's live call and put chains, its historical and synthetic contracts, and its
 ''' dated history of volatility model records. The live chains and everything derived from them
 ''' share the lock on moCallChain. The historical chains share the lock on moHistCallChain. History
-''' records and the call and put parameters share the lock on matHistory.
+''' records and the call and put parameters share the lock on moHistoryLock.
 ''' </summary>
 Public Class COptionable
    Implements IOptionable
@@ -44,6 +44,7 @@ Public Class COptionable
    Private matHistory() As TypeOptionableHistoryRecord
    Private mnNumRecords As Integer
    Private mbHistoryLoaded As Boolean
+   Private ReadOnly moHistoryLock As New Object
 
    ''' <summary>
    ''' A non-zero VolSum in these parameters makes OptionPriceEx use them in place of the dated
@@ -124,7 +125,7 @@ Public Class COptionable
             End If
          End If
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ReDim anSum(adDates.Length - 1)
 
@@ -191,7 +192,7 @@ Public Class COptionable
             End If
          End If
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ReDim anSum(adDates.Length - 1)
 
@@ -237,7 +238,7 @@ Public Class COptionable
          Dim sErrDesc As String = String.Empty   ' Native error description.
          Try
 
-            SyncLock (matHistory)
+            SyncLock (moHistoryLock)
                ' With no records, this returns Nothing, which for a Date is its default value and
                ' not a real trading date.
                If mnNumRecords <= 0 Then
@@ -270,7 +271,7 @@ Public Class COptionable
          ' * This assumes that the history records are in sorted
          ' * ascending order.
          ' ***********************************************************
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ' A default Date selects the last record instead of searching.
             If dDate = Nothing Then
@@ -562,7 +563,7 @@ Public Class COptionable
 
       Try
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             oDestination.BeginAddHistory()
             ' This copies matHistory.Length entries, which equals mnNumRecords only after
@@ -630,7 +631,7 @@ Public Class COptionable
          Dim sErrDesc As String = String.Empty   ' Native error description.
          Try
 
-            SyncLock (matHistory)
+            SyncLock (moHistoryLock)
                Return mtCallParams
             End SyncLock
 
@@ -641,7 +642,7 @@ Public Class COptionable
       End Get
 
       Set(ByVal value As TypeIVParamsDouble)
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
             mtCallParams = value
          End SyncLock
       End Set
@@ -654,7 +655,7 @@ Public Class COptionable
          Dim sErrDesc As String = String.Empty   ' Native error description.
          Try
 
-            SyncLock (matHistory)
+            SyncLock (moHistoryLock)
                Return mtPutParams
             End SyncLock
 
@@ -665,7 +666,7 @@ Public Class COptionable
       End Get
 
       Set(ByVal value As TypeIVParamsDouble)
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
             mtPutParams = value
          End SyncLock
       End Set
@@ -839,6 +840,8 @@ Public Class COptionable
             .Append(sUnderlyerSymbol)
             .Append("; ")
             .Append(bUseWeeklyOptions)
+            .Append("; ")
+            .Append(bRightEdge)
             sKey = .ToString()
          End With
 
@@ -1832,7 +1835,7 @@ Public Class COptionable
 
       Try
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             mnNumRecords = 0
             ReDim matHistory(100)
@@ -1851,7 +1854,7 @@ Public Class COptionable
 
       Try
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ' Growth adds 100 slots at a time. When full at 101 records, the array becomes 202
             ' slots long.
@@ -1878,7 +1881,7 @@ Public Class COptionable
 
       Try
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ' This trims the array to the exact record count. With zero records, ReDim to -1
             ' leaves an empty array.
@@ -1951,11 +1954,9 @@ Public Class COptionable
       End Get
 
       Set(ByVal value As IOptionable.enuSortingField)
-         ' Assigning the current value again clears a pending resort request.
+         ' Assigning the current value again leaves any pending resort request in place.
          If mnSortField <> value Then
             mbResort = True
-         Else
-            mbResort = False
          End If
          mnSortField = value
       End Set
@@ -2134,7 +2135,7 @@ Public Class COptionable
          ' * This assumes that the history records are in sorted
          ' * ascending order.
          ' ***********************************************************
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ' History is loaded here whatever the authorization. VolumeSum loads it only when
             ' authorized.
@@ -2189,7 +2190,7 @@ Public Class COptionable
             Return 0
          End If
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             nWhere = Array.BinarySearch(matHistory, dOnDate)
             If nWhere < 0 Then
@@ -2244,7 +2245,7 @@ Public Class COptionable
             Return 0
          End If
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             nWhere = Array.BinarySearch(matHistory, dOnDate)
             If nWhere < 0 Then
@@ -2313,13 +2314,17 @@ Public Class COptionable
             Return 0
          End If
 
-         SyncLock (matHistory)
+         SyncLock (moHistoryLock)
 
             ' The live price and rate are used only together. If either one is 0, both come from
             ' the history record.
             If mfUnderlyingPrice <> 0 AndAlso mfInterestRate <> 0 Then
                fStockPrice = mfUnderlyingPrice
                fInterestRate = mfInterestRate
+               nWhere = Array.BinarySearch(matHistory, dOnDate)
+               If nWhere < 0 Then
+                  nWhere = (Not nWhere) - 1
+               End If
             Else
                nWhere = Array.BinarySearch(matHistory, dOnDate)
                If nWhere < 0 Then
@@ -2358,6 +2363,9 @@ Public Class COptionable
                   Return CDbl(Math.Round(CDbl(dOptionPrice), 2))
                End If
             Else
+               If nWhere < 0 Then      ' earlier than the first record
+                  Return 0    ' failure
+               End If
                fImpliedVolatility = ImpliedVolatility(bCall, fStrikePrice, nNumDaysToExp, fStockPrice, _
                   matHistory(nWhere))
                If (fImpliedVolatility = 0) Then
@@ -2449,7 +2457,7 @@ Public Class COptionable
          Return False
       End If
 
-      SyncLock (matHistory)
+      SyncLock (moHistoryLock)
 
          nWhere = Array.BinarySearch(matHistory, dForDate)
          If nWhere < 0 Then
