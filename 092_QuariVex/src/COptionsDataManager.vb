@@ -87,7 +87,7 @@ Public Class COptionsDataManager
                 oDBOptionV1 = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOption)
 
                 ' In this branch an outdated version is only logged, and the method goes on.
-                If oDBOptionV1.DatabaseVersion < moDbVersionRequired Then
+                If oDBOptionV1 IsNot Nothing AndAlso oDBOptionV1.DatabaseVersion < moDbVersionRequired Then
                     modOTError.Log("Incorrent version for options database: installed={0}, required={1}", oDBOptionV1.DatabaseVersion.ToString, moDbVersionRequired.ToString)
                 End If
             End If
@@ -149,13 +149,16 @@ Public Class COptionsDataManager
             End If
             If goDBCD Is Nothing Then Return New COptionable(sSymbol, sCountry, sExchange)
 
-            SyncLock maoOptionData
+            moOptionDataLock.EnterWriteLock()
+            Try
 
                 If maoOptionData.TryGetValue(sSymbol, oOptionable) Then
                     oOptionable.RefCount += 1
                     Return oOptionable
                 End If
-            End SyncLock
+            Finally
+                moOptionDataLock.ExitWriteLock()
+            End Try
             oOptionable = New COptionable(sSymbol, sCountry, sExchange)
             oOptionable.RefCount = 1
 
@@ -200,10 +203,18 @@ Public Class COptionsDataManager
                     AndAlso oOptionable.HistoryStartDate = Date.MinValue)
             End If
 
-            SyncLock maoOptionData
+            Dim oCachedOptionable As COptionable
+            moOptionDataLock.EnterWriteLock()
+            Try
 
+                If maoOptionData.TryGetValue(sSymbol, oCachedOptionable) Then
+                    oCachedOptionable.RefCount += 1
+                    Return oCachedOptionable
+                End If
                 maoOptionData.Add(sSymbol, oOptionable)
-            End SyncLock
+            Finally
+                moOptionDataLock.ExitWriteLock()
+            End Try
             Return oOptionable
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
 
@@ -223,19 +234,21 @@ Public Class COptionsDataManager
 
             Dim oRealOptionable As COptionable = oOptionable
 
-            oRealOptionable.RefCount -= 1
-            If oRealOptionable.RefCount > 0 Then
+            moOptionDataLock.EnterWriteLock()
+            Try
+                oRealOptionable.RefCount -= 1
+                If oRealOptionable.RefCount > 0 Then
 
-                Return oRealOptionable.RefCount
-            End If
-
-            SyncLock maoOptionData
+                    Return oRealOptionable.RefCount
+                End If
 
                 If maoOptionData.ContainsKey(oRealOptionable.Symbol) Then
 
                     maoOptionData.Remove(oRealOptionable.Symbol)
                 End If
-            End SyncLock
+            Finally
+                moOptionDataLock.ExitWriteLock()
+            End Try
 
             Return 0
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
@@ -490,14 +503,15 @@ Public Class COptionsDataManager
         'write to cache
         oStopwatch.Restart()
 
-        ' The cache merge must run on the thread that owns moThreadSynch, so calls from
-        ' thread-pool workers go through Invoke, which blocks until the merge finishes.
+        ' While moThreadSynch exists, the cache merge runs on the thread that owns it, so calls
+        ' from thread-pool workers go through Invoke, which blocks until the merge finishes.
         ' bModeledData is passed as both bSaveChain and bHistory, so the chain is written to
         ' disk and the optionable flag stored only when modeled history was also downloaded
         ' successfully.
-        If moThreadSynch.InvokeRequired Then
+        Dim oThreadSynch As Windows.Forms.UserControl = moThreadSynch
+        If oThreadSynch IsNot Nothing AndAlso Not oThreadSynch.IsDisposed AndAlso oThreadSynch.InvokeRequired Then
             'we need to update the cache optionable through the delegate call
-            moThreadSynch.Invoke(moUpdateOptionableInCache, tSymbol, oRealOptionable, bChain, bModeledData, bModeledData, bForceUpdate)
+            oThreadSynch.Invoke(moUpdateOptionableInCache, tSymbol, oRealOptionable, bChain, bModeledData, bModeledData, bForceUpdate)
             oStopwatch.Stop()
             goOptionsDataTracing.TraceVerbose("{0}: Updating Option Chain Data in cache INVOKE took {1} ms.", sSymbol, oStopwatch.ElapsedMilliseconds)
 
