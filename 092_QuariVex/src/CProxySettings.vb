@@ -132,13 +132,14 @@ Friend Class CProxySettings
     ''' both untouched.
     ''' </summary>
     Public Sub EditSettings(ByVal oIni As CIni, ByVal sSection As String)
-        Dim oSettings As New frmProxySettings
+        Using oSettings As New frmProxySettings
 
         oSettings.Initialize(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
         If oSettings.ShowDialog() = Windows.Forms.DialogResult.OK Then
             oSettings.GetValues(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
             Save(oIni, sSection)
         End If
+        End Using
     End Sub
 
 End Class
