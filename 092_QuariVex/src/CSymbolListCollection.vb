@@ -80,6 +80,7 @@ Public Class CSymbolListCollection
         Dim sStackTrace As String = String.Empty
         Try
             List.Insert(index, oSymbolList)
+            Insert = True
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
         End Try
