@@ -28,7 +28,7 @@ Public Class CSymbolListFolder
 
     ''' <summary>
     ''' This is created on the first read of Lists. AddList(String), DeleteList and
-    ''' ContainsTimeframe use this field directly, so they expect the collection to exist already.
+    ''' ContainsTimeframe go through Lists, so the collection is created if needed.
     ''' </summary>
     Private moSymbolLists As CSymbolListCollection
 
@@ -258,10 +258,10 @@ Public Class CSymbolListFolder
             Dim sEM As String = String.Empty
 
             Try
-                ' Negative numeric IDs are user folders. Convert.ToInt32 turns a Nothing ID into
-                ' 0, which is not a user folder, and throws FormatException for a non-numeric ID
-                ' such as "MYGROUPS".
-                IsUserFolder = Convert.ToInt32(FolderID) < 0
+                ' Negative numeric IDs are user folders. A Nothing ID or a non-numeric ID such as
+                ' "MYGROUPS" is not a user folder.
+                Dim nID As Integer
+                IsUserFolder = Integer.TryParse(FolderID, nID) AndAlso nID < 0
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sEM)
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                         ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEM, False)
@@ -311,7 +311,7 @@ Public Class CSymbolListFolder
         Try
             ' The new list takes this folder's ID. The result is True only when the collection
             ' hands back a list.
-            Dim oList As CSymbolList = moSymbolLists.AddList(New CSymbolList(sListName, FolderID))
+            Dim oList As CSymbolList = Lists.AddList(New CSymbolList(sListName, FolderID))
 
             AddList = (oList Is Nothing = False)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sEM)
@@ -340,7 +340,7 @@ Public Class CSymbolListFolder
         Dim sEM As String = String.Empty
 
         Try
-            DeleteList = moSymbolLists.Remove(sListID)
+            DeleteList = Lists.Remove(sListID)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sEM)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEM, False)
@@ -352,7 +352,7 @@ Public Class CSymbolListFolder
         Dim sEM As String = String.Empty
 
         Try
-            DeleteList = moSymbolLists.Remove(oSymbolList)
+            DeleteList = Lists.Remove(oSymbolList)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sEM)
             modOTError.LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEM, False)
@@ -433,7 +433,7 @@ Public Class CSymbolListFolder
             Dim oList As CSymbolList
             ' Every list is checked instead of stopping at the first match. The result is True if
             ' any one list matches.
-            For Each oList In moSymbolLists
+            For Each oList In Lists
                 If oList.ContainsTimeframe(nTimeframeFilter, oTimeframe, bOnlyThisTimeframe) = True Then
                     bReturnValue = True
                 End If
