@@ -500,7 +500,7 @@ RenameList_Exit:
     Public Function AddRule(ByVal oSymbolList As CSymbolList, ByRef oCriteriaRule As CCriteriaRule) As Boolean
         Dim sExceptionInfo As String = String.Empty
         Try
-            oSymbolList.CriteriaRules.Add(oCriteriaRule)
+            AddRule = oSymbolList.CriteriaRules.Add(oCriteriaRule) IsNot Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
