@@ -518,6 +518,7 @@ Partial Public Class CSymbolListManager
         ' profile lists count down from MYSYMBOLS_LIST_ID_START, and sys and star lists count up
         ' from 1. Any other list type matches no case below, and 0 is returned.
         sSQL = String.Format("SELECT [MAX/MIN]([{0}]) AS [MinMaxId] FROM [{1}]", CStr(IIf(bForList = True, "ListID", "FolderID")), CStr(IIf(bForList, msSQLSymbolListTable, msSQLSymbolFolderTable)))
+        Try
         Select Case nListType
             Case enuListType.enuSystemList, enuListType.enuCustomGroup
                 'Adding a system or status list; start new ListIDs at negative one and go down from there
@@ -570,6 +571,9 @@ Partial Public Class CSymbolListManager
                 Return 1
 
         End Select
+        Finally
+            If rsMaxMin IsNot Nothing Then rsMaxMin.Close()
+        End Try
 
     End Function
 
