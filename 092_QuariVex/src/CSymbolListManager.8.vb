@@ -209,6 +209,8 @@ Partial Public Class CSymbolListManager
 
                     'Getting Sort Criteria
                     LoadOmniScriptSortCriteria(oXmlDoc.SelectSingleNode("OmniScript/SortCriterias"), oSymbolList, False)
+
+                    Return True
                 End If
 
             End If
