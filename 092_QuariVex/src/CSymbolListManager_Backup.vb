@@ -242,10 +242,10 @@ InvalidExit:
         sSQL = "DELETE * FROM [" & msSQLSymbolFolderTable & "]"
         DBSystemLists.ExecuteNonQuery(sSQL)
 
-        sSQL = "SELECT * INTO [" & msSQLSymbolListTable & "] FROM [" & msSQLSymbolListTableBackup & "]"
+        sSQL = "INSERT INTO [" & msSQLSymbolListTable & "] SELECT * FROM [" & msSQLSymbolListTableBackup & "]"
         DBSystemLists.ExecuteNonQuery(sSQL)
 
-        sSQL = "SELECT * INTO [" & msSQLSymbolFolderTable & "] FROM [" & msSQLSymbolFolderTableBackup & "]"
+        sSQL = "INSERT INTO [" & msSQLSymbolFolderTable & "] SELECT * FROM [" & msSQLSymbolFolderTableBackup & "]"
         DBSystemLists.ExecuteNonQuery(sSQL)
 
         DeleteBackupDBTables()
