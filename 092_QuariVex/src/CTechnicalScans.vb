@@ -74,8 +74,8 @@ Public Class CTechnicalScans
 
             'Create our dp (does not need to load the cache file)
             moDP = goDPMgr.CreateDP("DELL", "US", "NASDAQ", ZenveLor.enuSymbolType.enuSymbolTypeStock, New VelnoMex.CPeriod(ZenveLor.enuPeriodicity.enuPeriodDaily, 1))
-            ' Set only after moDP exists, because LoadDPData writes into moDP without checking
-            ' it.
+            ' Set only after moDP exists, so it is True only when LoadDPData can write into
+            ' moDP.
             mbInitialized = True
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
@@ -375,6 +375,7 @@ Public Class CTechnicalScans
             End If
 
             'Populate our dp object
+            If moDP Is Nothing Then Return False
             moDP.SetSymbol(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nType)
             moDP.OptionData = New COptionable(tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange)
             ' Old calculations and bars are cleared first, so results from the previous symbol
