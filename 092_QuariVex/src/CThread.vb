@@ -259,6 +259,8 @@ Public Class CThread
 
     Public Sub StartThread(ByVal oThreadProc As ThreadStart)
 
+        mbStop = False
+        mbCanceled = False
         moThread = New Thread(oThreadProc)
         moThread.Name = msName
         moThread.Start()
