@@ -77,9 +77,7 @@ Public Class CThreadPool
            End Get
            'DateReceived -  12/09/2005
            Set(ByVal value As Integer)
-               If mnLastErrNumber = 0 Then
-                   mnLastErrNumber = value
-               End If
+               Interlocked.CompareExchange(mnLastErrNumber, value, 0)
            End Set
        End Property
 
