@@ -46,8 +46,12 @@ Friend Class CZip
                 Throw New FileNotFoundException("The specified file " & sFileToZip & "could not be found. Zipping aborted.")
             End If
 
-            'if Append is True open existing Zip file - else create a new one.
-            hZipFile = New FileStream(sZipFile, IIf(bAppend, FileMode.Open, FileMode.Create))
+            'if Append is True copy the existing Zip file into memory - then create a new one.
+            Dim oExisting As MemoryStream = Nothing
+            If bAppend Then
+                oExisting = New MemoryStream(System.IO.File.ReadAllBytes(sZipFile))
+            End If
+            hZipFile = New FileStream(sZipFile, FileMode.Create)
 
             'Create the ZipOutputStream
             oZipStream = New ZipOutputStream(hZipFile)
@@ -58,14 +62,22 @@ Friend Class CZip
             If bAppend = True Then
                 'If append Is True, Set up a ZipFile Object
                 'to retrieve the files already in the Zip file
-                hZip = New ZipFile(hZipFile)
+                hZip = New ZipFile(oExisting)
                 'initialize the enumerator to traverse all the entries of the Zip file
                 'and reload Them to the newly created zip
                 oZipEntryEnumerator = hZip.GetEnumerator()
-                Do
+                While oZipEntryEnumerator.MoveNext()
                     oFunctionReturn = CType(oZipEntryEnumerator.Current, ZipEntry)
-                    oZipStream.PutNextEntry(oFunctionReturn)
-                Loop While oZipEntryEnumerator.MoveNext()
+                    Dim oCopy As New ZipEntry(oFunctionReturn.Name)
+                    oCopy.DateTime = oFunctionReturn.DateTime
+                    oZipStream.PutNextEntry(oCopy)
+                    If oFunctionReturn.IsFile Then
+                        Dim oEntryStream As Stream = hZip.GetInputStream(oFunctionReturn)
+                        StreamUtils.Copy(oEntryStream, oZipStream, New Byte(4095) {})
+                        oEntryStream.Close()
+                    End If
+                End While
+                hZip.Close()
             End If
             'Now we can set up the file to be added
             oSourceFile = New FileStream(sFileToZip, FileMode.Open, FileAccess.Read)
@@ -259,7 +271,14 @@ Friend Class CZip
             oFunctionReturn = oZipInputStream.GetNextEntry()
             Do While Not IsNothing(oFunctionReturn)
                 ' Every entry name is checked by GetExtractPath before any file is created for it.
-                hFileStream = New FileStream(GetExtractPath(sExtractDir, oFunctionReturn.Name), FileMode.Create, FileAccess.Write)
+                Dim sTargetPath As String = GetExtractPath(sExtractDir, oFunctionReturn.Name)
+                If oFunctionReturn.IsDirectory Then
+                    Directory.CreateDirectory(sTargetPath)
+                    oFunctionReturn = oZipInputStream.GetNextEntry()
+                    Continue Do
+                End If
+                Directory.CreateDirectory(Path.GetDirectoryName(sTargetPath))
+                hFileStream = New FileStream(sTargetPath, FileMode.Create, FileAccess.Write)
                 While True
                     nSize = oZipInputStream.Read(aoBuffer, 0, aoBuffer.Length)
                     ' Read returns 0 at the end of the current entry, not the end of the archive.
