@@ -193,7 +193,14 @@ Partial Public Class ctlOmniScans
 			' A zero timeout tests the lock without blocking. If another process owns it, the
 			' handle is closed at once so this instance never holds an unowned mutex. Any
 			' exception falls through to a return value of False.
-			If moOmniScanUILock.WaitOne(0, False) = False Then
+			Dim bAcquired As Boolean
+			Try
+				bAcquired = moOmniScanUILock.WaitOne(0, False)
+			Catch exAbandoned As System.Threading.AbandonedMutexException
+				' The previous owner ended without releasing the lock; this instance now owns it.
+				bAcquired = True
+			End Try
+			If bAcquired = False Then
 				moOmniScanUILock.Close()
 				moOmniScanUILock = Nothing
 				MsgBox(TL("Another application is currently editing the OmniScan lists." & vbCrLf & "Please close the OmniScan editor in the other application and try again."), vbExclamation, "OmniScan Already Opened")
