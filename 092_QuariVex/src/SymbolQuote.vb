@@ -435,7 +435,7 @@ Public Class CSymbolCorrection : Implements IComparable
     Public Function Size(ByVal bTimeStamps As Boolean, ByVal nPriceType As enuPriceType) As Integer
         Dim sStack As String = String.Empty
         Try
-            Size = tSymbol.Size + Len(nNumCorrections) + (nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps))
+            Size = tSymbol.Size + Len(CShort(0)) + (nNumCorrections * TypeCorrection.Size(nPriceType, bTimeStamps))
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
@@ -466,8 +466,12 @@ Public Class CSymbolCorrection : Implements IComparable
         Try
             ' Makes the destination the same length as the source. The symbol is not copied, so
             ' the destination keeps its own.
-            ReDim oDst.atCorrections(nNumCorrections - 1)
-            Me.atCorrections.CopyTo(oDst.atCorrections, 0)
+            If (Me.atCorrections IsNot Nothing) Then
+                ReDim oDst.atCorrections(nNumCorrections - 1)
+                Me.atCorrections.CopyTo(oDst.atCorrections, 0)
+            Else
+                oDst.atCorrections = Nothing
+            End If
             oDst.nNumCorrections = Me.nNumCorrections
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
