@@ -87,7 +87,7 @@ Public Structure TypeQuote
             ' tCorrectedQuote keep what the caller passed in.
             tCorrectedQuote.SetQuote(fOpen, fHigh, fLow, fClose, fVolume)
             If CheckForZeroPrices(False, tCorrectedQuote, nPrice, bCorrected) Then
-                If (nPrice And enuPriceMask.enuClose) <> 0 OrElse nPrice <> enuPriceMask.enuClose Then
+                If Not bCorrected OrElse tCorrectedQuote.fClose = 0 Then
                     Return enuPriceError.enuZero
                 End If
                 Return enuPriceError.enuNone
