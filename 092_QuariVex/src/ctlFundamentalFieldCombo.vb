@@ -82,6 +82,12 @@ Partial Public Class ctlFundamentalFieldCombo
         End Try
     End Sub
 
+    Private Sub ctlFundamentalFieldCombo_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If goFundamentalScans IsNot Nothing Then
+            RemoveHandler goFundamentalScans.FundamentalFieldsChanged, AddressOf LoadFundamentalFields
+        End If
+    End Sub
+
     Private Sub LoadFundamentalFields()
         Const sPROC As String = "ctlFundamentalFieldCombo.LoadFundamentalFields()"
         Dim sCallStack As String = String.Empty
@@ -108,11 +114,12 @@ Partial Public Class ctlFundamentalFieldCombo
                     End If
                 Next
                 ' Selects the first field in sorted order while change events are suppressed.
-                SelectedIndex = 0
+                If Items.Count > 0 Then SelectedIndex = 0
             End If
-            mbSuspendFieldChangeEvent = False
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
+        Finally
+            mbSuspendFieldChangeEvent = False
         End Try
     End Sub
 
@@ -131,11 +138,11 @@ Partial Public Class ctlFundamentalFieldCombo
                     nPrecision = 3
                 End If
                 Return " (millions)"
-            Case Is < 1000
-                nPrecision = 3
-                Return ""
             Case Is < 5
                 nPrecision = 4
+                Return ""
+            Case Is < 1000
+                nPrecision = 3
                 Return ""
             Case Else
                 Return ""
