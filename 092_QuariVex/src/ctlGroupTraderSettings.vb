@@ -46,7 +46,7 @@ Public Class ctlGroupTraderSettings
                 Case Else
                     optMajority.Checked = True
             End Select
-            chkWeightedVoting.Checked = tSettings.bWeightedVoting
+            chkWeightedVoting.Checked = tSettings.bWeightedVoting AndAlso cmbSortField.SelectedIndex <= CInt(IIf(mbETF, 3, 2))
             chkPlotGroupChart.Checked = tSettings.bPlotGroupChart
             chkFastPlotting.Checked = tSettings.bFastPlotting
             chkRunStrategiesOnGroupSymbols.Checked = tSettings.bRunStrategiesOnGroupSymbols
@@ -119,12 +119,12 @@ Public Class ctlGroupTraderSettings
             tSettings.bRunStrategiesOnGroupSymbols = chkRunStrategiesOnGroupSymbols.Checked
 
             ' custom parameters -----------------------------
-            tSettings.nCorrelationPeriods = CInt(txtCorrelationPeriods.Text)
-            tSettings.nCorrelationEMAPeriods = CInt(txtCorrelationEMAPeriods.Text)
-            tSettings.nCorrelationSecantPeriods = CInt(txtCorrelationSecandPeriods.Text)
+            If IsNumeric(txtCorrelationPeriods.Text) Then tSettings.nCorrelationPeriods = CInt(txtCorrelationPeriods.Text)
+            If IsNumeric(txtCorrelationEMAPeriods.Text) Then tSettings.nCorrelationEMAPeriods = CInt(txtCorrelationEMAPeriods.Text)
+            If IsNumeric(txtCorrelationSecandPeriods.Text) Then tSettings.nCorrelationSecantPeriods = CInt(txtCorrelationSecandPeriods.Text)
 
-            tSettings.nBetaCorrelationPeriods = CInt(txtBetaCorrelationPeriods.Text)
-            tSettings.nRelativeStrengthPeriods = CInt(txtRelativeStrenghtPeriods.Text)
+            If IsNumeric(txtBetaCorrelationPeriods.Text) Then tSettings.nBetaCorrelationPeriods = CInt(txtBetaCorrelationPeriods.Text)
+            If IsNumeric(txtRelativeStrenghtPeriods.Text) Then tSettings.nRelativeStrengthPeriods = CInt(txtRelativeStrenghtPeriods.Text)
 
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sEH)
