@@ -70,7 +70,7 @@ Public Class ctlNSSymbolLookup
 
       ReDim malviAllListViewItems(Me.lvSymbols.Items.Count - 1)
       ' This must run after LoadSymbolArrays. Setting SelectedIndex there fills the list view with
-      ' the index items followed by the stock items, and that order is what gets copied here.
+      ' the index and stock items in one ascending order, and that order is what gets copied here.
       Me.lvSymbols.Items.CopyTo(malviAllListViewItems, 0)
 
     Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
@@ -438,8 +438,7 @@ Public Class ctlNSSymbolLookup
       ' For any other index the list is left empty.
       Select Case Me.cboSearchFolder.SelectedIndex
         Case mnALLSYMBOLS
-          Me.lvSymbols.Items.AddRange(malviIndexListViewItems)
-          Me.lvSymbols.Items.AddRange(malviStockListViewItems)
+          Me.lvSymbols.Items.AddRange(malviIndexListViewItems.Concat(malviStockListViewItems).OrderBy(Function(oItem) oItem.Text, StringComparer.Ordinal).ToArray())
 
         Case mnSTOCKSYMBOLS
           Me.lvSymbols.Items.AddRange(malviStockListViewItems)
