@@ -510,13 +510,12 @@ Public Class ctlNSTreeview
             bHasFocus = tvTreeView.Focused
             ' refresh Symbol Counts
             nIndex = 1
-            ' TopNode is Nothing on an empty tree, so at least one node must exist before this
-            ' runs.
+            ' TopNode is Nothing on an empty tree, and then every label is blanked.
             oCurNode = tvTreeView.TopNode
             ' The TopNode row never shows a count. Label n + 1 belongs to the nth row after
             ' TopNode.
             CType(mcolSymbolCountLabels(nIndex), Label).Text = ""
-            Do While Not oCurNode.NextVisibleNode Is Nothing
+            Do While Not oCurNode Is Nothing AndAlso Not oCurNode.NextVisibleNode Is Nothing
                 nIndex += 1
                 oCurNode = oCurNode.NextVisibleNode
 
@@ -565,6 +564,7 @@ Public Class ctlNSTreeview
 
             ' refresh selected Symbol Count
             oCurNode = tvTreeView.TopNode
+            If oCurNode Is Nothing Then Exit Sub
             Do While Not oCurNode.NextVisibleNode Is Nothing
                 nIndex += 1
                 oCurNode = oCurNode.NextVisibleNode
