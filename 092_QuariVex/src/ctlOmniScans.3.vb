@@ -580,18 +580,17 @@ Partial Public Class ctlOmniScans
 
       Cursor.Current = Cursors.WaitCursor
 
-      lvCriteriaRules.BeginUpdate()
-
       If (Me.SelectedList IsNot Nothing AndAlso lvCriteriaRules.SelectedItems.Count > 0) Then
+        lvCriteriaRules.BeginUpdate()
 
         ' start with the second item, as there is no where up for the first item
         For nIdx = 1 To lvCriteriaRules.Items.Count - 1
 
           ' Row nIdx is checked against SelectedList.CriteriaRules at the same index, so the
           ' list view must hold exactly one row per rule, in rule order. Blank rules never move
-          ' up, and the beep is given only for a single selection.
+          ' up, and the beep is given only when the blank row is the single selection.
           If (SelectedList.CriteriaRules.Item(nIdx).CriteriaRuleType = enuCriteriaRuleType.enuBlank) Then
-            If (lvCriteriaRules.SelectedItems.Count = 1) Then
+            If (lvCriteriaRules.SelectedItems.Count = 1 AndAlso lvCriteriaRules.Items(nIdx).Selected) Then
               Beep()
             End If
             Continue For
@@ -629,7 +628,7 @@ Partial Public Class ctlOmniScans
               ' nFirstSelIdx starts at Items.Count, so the clearing loop below does nothing
               ' unless at least one row moved.
               If (nIdx < nFirstSelIdx) Then
-                nFirstSelIdx = nIdx
+                nFirstSelIdx = nIdx - 1
               End If
 
               bDone = True
@@ -692,9 +691,8 @@ Partial Public Class ctlOmniScans
 
       Cursor.Current = Cursors.WaitCursor
 
-      lvCriteriaRules.BeginUpdate()
-
       If (Me.SelectedList IsNot Nothing AndAlso lvCriteriaRules.SelectedItems.Count > 0) Then
+        lvCriteriaRules.BeginUpdate()
 
         For nIdx = lvCriteriaRules.Items.Count - 2 To 0 Step -1
 
