@@ -337,6 +337,7 @@ Partial Public Class ctlOmniScans
                             ' rule. This path returns before the dialog reference is cleared
                             ' below.
                             mfrmSaveAsDlg.Close()
+                            mfrmSaveAsDlg.Dispose()
                             mfrmTechFormulaEditor.Text = "Formula Builder - " & oSelectedRule.Name
                             mfrmTechFormulaEditor.ChangeToSaveUI("Save", "Select to save changes.")
                             mfrmTechFormulaEditor.ShowSymbolButton = False
@@ -365,6 +366,7 @@ Partial Public Class ctlOmniScans
             ' Reached both after a save and when the Save As dialog is cancelled. Clearing the
             ' field makes the next save build a fresh dialog.
             mfrmSaveAsDlg.Close()
+            mfrmSaveAsDlg.Dispose()
             mfrmSaveAsDlg = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sSource)
@@ -400,13 +402,14 @@ Partial Public Class ctlOmniScans
 
 
             currentFormula = mgr.GetNamedFormula(oSelectedRule.Name)
-            ' A name with no stored formula is added. If adding fails, the message is shown but
-            ' the compile step below still runs against that name.
+            ' A name with no stored formula is added. If adding fails, the message is shown and
+            ' the editor stays open with the changes.
             If currentFormula Is Nothing Then
                 If mgr.AddNamedFormula(oSelectedRule.Name, e.FormulaText, e.Description, "") Then
                     currentFormula = mgr.GetNamedFormula(oSelectedRule.Name)
                 Else
                     NSMsgBox("Unable to save changes to the current Criteria Rule.", MsgBoxStyle.Information, "Criteria Library")
+                    Exit Sub
                 End If
             Else
                 mgr.EditNamedFormula(oSelectedRule.Name, e.FormulaText, e.Description)
@@ -625,7 +628,7 @@ Partial Public Class ctlOmniScans
 20:         mnuAddCriteriaRule.MenuItems.Clear()
 30:         mnuAddCriteriaRule.MenuItems.Add(mnuAddTechFormulaRule)
 40:         mnuAddCriteriaRule.MenuItems.Add(mnuAddFundamentalRangeRule)
-50:         mnuAddFundamentalRangeRule.Enabled = Not SelectedList.HasMySymbolsStartLists
+50:         mnuAddFundamentalRangeRule.Enabled = SelectedList IsNot Nothing AndAlso Not SelectedList.HasMySymbolsStartLists
 
 60:         Dim mnuLibrary As MenuItem = mnuAddCriteriaRule.MenuItems.Add("Criteria Library")
 70:         mnuLibrary.MenuItems.AddRange(GetLibraryMenuItems)
