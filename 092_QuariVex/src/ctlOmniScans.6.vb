@@ -69,10 +69,10 @@ Partial Public Class ctlOmniScans
 			bHaveMultipleLvItems = lvStartLists.SelectedIndices.Count > 1
 
 			'Enable/disable by applying business rules.
-			mnuAddStartList.Enabled = Me.SelectedList.IsEditable
+			mnuAddStartList.Enabled = (Me.SelectedList IsNot Nothing AndAlso Me.SelectedList.IsEditable)
 			' Adding depends only on the selected list being editable. Deleting also needs at
 			' least one start list selected.
-			mnuDeleteStartList.Enabled = (bHaveSelectedLvItems AndAlso Me.SelectedList.IsEditable)
+			mnuDeleteStartList.Enabled = (bHaveSelectedLvItems AndAlso Me.SelectedList IsNot Nothing AndAlso Me.SelectedList.IsEditable)
 
 			'Set menu text to singular or plural as appropriate.
 			mnuAddStartList.Text = TL("Add List")
@@ -493,6 +493,8 @@ Partial Public Class ctlOmniScans
 			IsProcessing = False
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
+		Finally
+			IsProcessing = False
 		End Try
 	End Sub   'AddNewList
 
@@ -503,6 +505,7 @@ Partial Public Class ctlOmniScans
 				CloneList()
 			End If
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+			IsProcessing = False
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
 		End Try
 	End Sub
@@ -559,7 +562,7 @@ Partial Public Class ctlOmniScans
 				' oNewGroup is set here, because a custom group that could not be duplicated has
 				' already returned.
 				oList = goSymbolListManager.AddSymbolList(oFolder, IOmniScansList.enuListType.enuCustomGroup, oNewGroup.Symbol)
-				oList.ListName = oNewGroup.DisplayName
+				If oList IsNot Nothing Then oList.ListName = oNewGroup.DisplayName
 			Else
 				' The new list type follows the destination folder: pair trade in a pair-trader
 				' folder, otherwise scan.
