@@ -203,6 +203,7 @@ Partial Public Class ctlOmniScans
         Dim oFolder As CSymbolListFolder
 
         IsProcessing = True
+        Try
 
         oFolder = goSymbolListManager.AddFolder(Nothing)
         If oFolder IsNot Nothing Then
@@ -211,10 +212,13 @@ Partial Public Class ctlOmniScans
             moTreeView.SelectedNode = oFolderNode
             Me.ctlNSTreeview.RefreshSymbolCount(True)
             Me.ctlNSTreeview.EnsureSelectedNodeVisible(1)
+            IsProcessing = False
             OnRenameFolder(Nothing, Nothing)
         End If
 
+        Finally
         IsProcessing = False
+        End Try
     End Sub
 
     Private Sub OnDeleteFolder(ByVal sender As Object, ByVal e As EventArgs)
@@ -232,6 +236,7 @@ Partial Public Class ctlOmniScans
 
         If IsProcessing Then Exit Sub
         IsProcessing = True
+        Try
 
         If SelectedFolder IsNot Nothing Then
             ' The ID is read before deletion so FolderDeleted can still report it.
@@ -244,7 +249,9 @@ Partial Public Class ctlOmniScans
             End If
         End If
 
+        Finally
         IsProcessing = False
+        End Try
     End Sub
 
     Private Sub OnRenameFolder(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -275,9 +282,9 @@ Partial Public Class ctlOmniScans
 
         Try
             oFolderNode = FindFirstEditableFolderNode(True)
-            oFolder = oFolderNode.Folder
 
             If oFolderNode IsNot Nothing Then
+                oFolder = oFolderNode.Folder
 
                 RaiseEvent BeforeAddList()
 
