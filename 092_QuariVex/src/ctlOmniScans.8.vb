@@ -404,8 +404,6 @@ Partial Public Class ctlOmniScans
                 End If
             End With
         Next index
-        ReDim Preserve mnuFields(mnuFields.GetUpperBound(0) + 1)
-        mnuFields(mnuFields.GetUpperBound(0)) = mnuItem
 
         Return mnuFields
     End Function
