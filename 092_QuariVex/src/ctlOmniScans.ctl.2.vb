@@ -55,6 +55,7 @@ Partial Public Class ctlOmniScans
 
             ' Counts are refreshed once, after every list node is added.
             ctlNSTreeview.LoadingTreeview = True
+            Try
 
             Dim oMyNode As CNSTreeNodeFolder = FindStaticFolderNode()
             ' Clearing first makes the re-add below replace the folder's list nodes instead of
@@ -64,7 +65,9 @@ Partial Public Class ctlOmniScans
             AddListNodes(oMyNode, oMyNode.Folder.Lists)
 
             ctlNSTreeview.RefreshSymbolCount(False)
+            Finally
             ctlNSTreeview.LoadingTreeview = False
+            End Try
 
             goFundamentalScans.RaiseFieldsUpdatedEvent()
 
@@ -90,6 +93,7 @@ Partial Public Class ctlOmniScans
 
             If IsInitialized Then
                 ctlNSTreeview.LoadingTreeview = True
+                Try
 
                 Dim oMyNode As CNSTreeNodeFolder = FindGroupsFolderNode()
                 oMyNode.Nodes.Clear()
@@ -98,7 +102,9 @@ Partial Public Class ctlOmniScans
                 AddListNodes(oMyNode, oMyNode.Folder.Lists)
 
                 ctlNSTreeview.RefreshSymbolCount(False)
+                Finally
                 ctlNSTreeview.LoadingTreeview = False
+                End Try
             End If
 
             ' Raised whether or not the tree was rebuilt.
