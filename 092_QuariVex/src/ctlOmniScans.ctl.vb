@@ -114,6 +114,6 @@ Partial Public Class ctlOmniScans
     ''' after the current event handler returns. Only integer values travel in wParam and lParam, so
     ''' no object reference reaches the handler through the message.
     ''' </summary>
-    Private Declare Ansi Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Long) As Long
+    Private Declare Ansi Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Integer) As Long
 
 End Class
