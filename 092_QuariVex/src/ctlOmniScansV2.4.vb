@@ -68,7 +68,7 @@ Partial Public Class ctlOmniScansV2
                 ' The empty check comes before any field is assigned, so an all-blank formula
                 ' leaves the rule unchanged.
                 If e.FormulaText.Trim.Length = 0 Then
-                    NSMsgBox(modLocalize.TL("The Technical Formula is empty.  The Criteria Rule could not be updated."), MsgBoxStyle.Question Or MsgBoxStyle.YesNo, modLocalize.TL("OmniScan Criteria Rule Update"))
+                    NSMsgBox(modLocalize.TL("The Technical Formula is empty.  The Criteria Rule could not be updated."), MsgBoxStyle.Question, modLocalize.TL("OmniScan Criteria Rule Update"))
                     Exit Sub
                 End If
 
@@ -256,6 +256,7 @@ Partial Public Class ctlOmniScansV2
                     ' through the Save button handler.
                     If response = MsgBoxResult.No Then
                         mfrmSaveAsDlg.Close()
+                        mfrmSaveAsDlg.Dispose()
                         mfrmTechFormulaEditor.Text = "Formula Builder - " & newRule.Name
                         mfrmTechFormulaEditor.ChangeToSaveUI("Save", "Select to save changes.")
                         mfrmTechFormulaEditor.ShowSymbolButton = False
@@ -273,6 +274,7 @@ Partial Public Class ctlOmniScansV2
             End If
             ' On Cancel no rule is stored, and the dialog is closed and released.
             mfrmSaveAsDlg.Close()
+            mfrmSaveAsDlg.Dispose()
             Me.mfrmSaveAsDlg = Nothing
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
@@ -320,6 +322,7 @@ Partial Public Class ctlOmniScansV2
                     vTempNF = oNFM.GetNamedFormula(oCRRule.Name)
                 Else
                     NSMsgBox("Unable to save changes to the current Criteria Rule.", MsgBoxStyle.Information, "Criteria Library")
+                    Exit Sub
                 End If
             Else
                 oNFM.EditNamedFormula(oCRRule.Name, e.FormulaText, e.Description)
@@ -582,8 +585,8 @@ Partial Public Class ctlOmniScansV2
             bSelectedMultipleStartLists = (Me.lvStartLists.SelectedIndices.Count > 1)
 
             ' Both Add and Delete are disabled when the selected list is not editable.
-            mnuAddStartList.Enabled = Me.SelectedList.IsEditable
-            mnuDeleteStartList.Enabled = (bSelectedStartLists AndAlso Me.SelectedList.IsEditable)
+            mnuAddStartList.Enabled = (Me.SelectedList IsNot Nothing AndAlso Me.SelectedList.IsEditable)
+            mnuDeleteStartList.Enabled = (bSelectedStartLists AndAlso Me.SelectedList IsNot Nothing AndAlso Me.SelectedList.IsEditable)
 
             mnuAddStartList.Text = modLocalize.TL("Add List")
             mnuDeleteStartList.Text = Convert.ToString(IIf(bSelectedMultipleStartLists, modLocalize.TL("Delete Lists"), modLocalize.TL("Delete List")))
