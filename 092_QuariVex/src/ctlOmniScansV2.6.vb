@@ -42,6 +42,7 @@ Partial Public Class ctlOmniScansV2
         Dim oFolder As CSymbolListFolder
 
         IsProcessing = True
+        Try
         oFolder = goSymbolListManager.AddFolder(Nothing)
         ' AddFolder returning Nothing leaves the tree unchanged and raises no event.
         If Not oFolder Is Nothing Then
@@ -51,9 +52,12 @@ Partial Public Class ctlOmniScansV2
             moTreeView.SelectedNode = oNode
             ctlNSTreeview.RefreshSymbolCount(True)
             ctlNSTreeview.EnsureSelectedNodeVisible(1)
+            IsProcessing = False
             OnRenameFolder(Nothing, Nothing)
         End If
+        Finally
         IsProcessing = False
+        End Try
     End Sub
 
     Private Sub OnDeleteFolder(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -73,6 +77,7 @@ Partial Public Class ctlOmniScansV2
 
         If IsProcessing Then Exit Sub
         IsProcessing = True
+        Try
 
         If Not SelectedFolder Is Nothing Then
             ' The ID is captured before deletion so FolderDeleted can still carry it afterwards.
@@ -87,7 +92,9 @@ Partial Public Class ctlOmniScansV2
             End If
         End If
 
+        Finally
         IsProcessing = False
+        End Try
     End Sub
 
     Private Sub OnRenameFolder(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -127,8 +134,8 @@ Partial Public Class ctlOmniScansV2
 
         Try
             oFolderNode = FindFirstEditableFolderNode(True)
-            oFolder = oFolderNode.Folder
             If Not oFolderNode Is Nothing Then
+                oFolder = oFolderNode.Folder
                 ' BeforeAddList is raised even when the import then returns Nothing.
                 RaiseEvent BeforeAddList()
                 oList = goSymbolListManager.ImportList(oFolder)
