@@ -154,8 +154,6 @@ Partial Public Class ctlOmniScansV2
             ' ListRecalculated. When server scans are off, it also never reaches the script update
             ' below.
             If oCriteriaRule.IsBlankRule Then
-                goMouse.Done()
-                Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
                 Return False
             End If
             ' tell script manager that a rule change occurred
@@ -165,6 +163,8 @@ Partial Public Class ctlOmniScansV2
             End If
             'script manager will automatically update the symbol count on its own thread
         Finally
+            Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
+            goMouse.Done()
         End Try
         ' This point is reached only for non-blank rules, so the count refresh, the change flag
         ' and the event all follow a real criteria change.
@@ -173,8 +173,6 @@ Partial Public Class ctlOmniScansV2
         ' if later lists are not.
         mbUserListsChanged = mbUserListsChanged Or SelectedList.IsUserList
         RaiseEvent ListRecalculated(SelectedList.ListID)
-        Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
-        goMouse.Done()
         ' The value passed back is the modified flag that AnalyzeList set.
         Return bModified
     End Function
