@@ -482,9 +482,9 @@ Partial Public Class ctlOmniScansV2
             goMouse.Busy()
             Cursor.Current = Cursors.WaitCursor
 
-            lvCriteriaRules.BeginUpdate()
-
             If Not SelectedList Is Nothing AndAlso lvCriteriaRules.SelectedItems.Count > 0 Then
+                lvCriteriaRules.BeginUpdate()
+
                 ' Start at row 1 because row 0 cannot move up. Going top to bottom lets a
                 ' contiguous selected block move up as a unit: once a row moves, it is deselected,
                 ' so the next selected row sees an unselected row above it. A block that already
@@ -495,7 +495,7 @@ Partial Public Class ctlOmniScansV2
                     If SelectedList.CriteriaRules(nIndex).CriteriaRuleType = enuCriteriaRuleType.enuBlank Then
                         ' A blank rule cannot be moved. The beep is given only when it is the sole
                         ' selection, so a multi-row move passes over it silently.
-                        If lvCriteriaRules.SelectedItems.Count = 1 Then
+                        If lvCriteriaRules.SelectedItems.Count = 1 AndAlso lvCriteriaRules.Items(nIndex).Selected Then
                             Beep()
                         End If
 
@@ -524,7 +524,7 @@ Partial Public Class ctlOmniScansV2
                             lvCriteriaRules.Items(nIndex - 1).Selected = True
 
                             If nIndex < nClearIndex Then
-                                nClearIndex = nIndex
+                                nClearIndex = nIndex - 1
                             End If
 
                             bMoved = True
@@ -584,9 +584,8 @@ Partial Public Class ctlOmniScansV2
             goMouse.Busy()
             Cursor.Current = Cursors.WaitCursor
 
-            lvCriteriaRules.BeginUpdate()
-
             If SelectedList Is Nothing = False AndAlso lvCriteriaRules.SelectedItems.Count > 0 Then
+                lvCriteriaRules.BeginUpdate()
 
                 ' Start one row above the bottom and go upwards so a contiguous selected block
                 ' moves down as a unit. A rule never moves below a blank placeholder, so the
@@ -731,7 +730,11 @@ Partial Public Class ctlOmniScansV2
 
         'Update the rule if selected.
         Try
-            If SelectedRule Is Nothing Then Return False
+            If SelectedRule Is Nothing Then
+                goMouse.Done()
+                Cursor.Current = Cursors.Default
+                Return False
+            End If
 
             ' With nothing selected, nRuleIndex stays 0, so the first rule is the one updated or
             ' removed.
