@@ -90,9 +90,10 @@ Partial Public Class ctlOmniScansV2
             End If
 
             EnableCriteriaRuleButtons()
-            lvCriteriaRules.EndUpdate()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
+        Finally
+            lvCriteriaRules.EndUpdate()
         End Try
     End Sub
     Private Sub DisplayCompileErrors(ByRef sErrors As String)
