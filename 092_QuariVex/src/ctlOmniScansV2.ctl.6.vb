@@ -380,9 +380,6 @@ Partial Public Class ctlOmniScansV2
 
         Next
 
-        ReDim Preserve aryMenuItems(UBound(aryMenuItems) + 1)
-        aryMenuItems(aryMenuItems.GetUpperBound(0)) = oMenuItem
-
         Return aryMenuItems
 
     End Function
