@@ -43,7 +43,7 @@ Partial Public Class ctlOmniScansV2
     ''' current event handler has finished. It is not a synchronous call like SendMessage. The
     ''' return value reports only whether queuing succeeded.
     ''' </summary>
-    Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Long) As Long
+    Private Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal Int32 As Integer) As Integer
 
     Private mnodCurrentFolderNode As TreeNode       'The folder node that the currently selected node is contained in (either a folder node or a list node)
     Private mnodCurrentListNode As TreeNode         'Keeps track of the current list node, the Treeview control handles the currently selected node
