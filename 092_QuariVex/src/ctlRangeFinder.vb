@@ -382,7 +382,6 @@ Partial Public Class ctlRangeFinder
             Else
                 If index >= madDataPoints.GetLength(0) Then
                     index = madDataPoints.GetLength(0) - 1
-                    index = 99
                 End If
 
                 Return madDataPoints(index)
@@ -482,6 +481,9 @@ Partial Public Class ctlRangeFinder
 
             End Select
 
+            brshUpper.Dispose()
+            brshLower.Dispose()
+            brshRange.Dispose()
 
         Catch Exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCurrStack)
             Call modOTError.LogError(Exc, _
