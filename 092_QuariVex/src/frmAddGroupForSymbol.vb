@@ -54,6 +54,7 @@ Public Class frmAddGroupForSymbol
             goMouse.Busy()
 
             Dim coResults As List(Of TELDAREL.ExtendedSymbolInfo)
+            Dim bConnected As Boolean = False
 
 
             Try
@@ -64,6 +65,7 @@ Public Class frmAddGroupForSymbol
 
                 m_api.Initialize(sUser, sPassword, Application.ProductName, Application.ProductVersion, 30)
                 m_api.Connect()
+                bConnected = True
 
 
                 goProcess.ProcessMajor = TL("Successfully connected to TELDAREL Analytics service.")
@@ -81,8 +83,9 @@ Public Class frmAddGroupForSymbol
             Catch ex As Exception
 
                 ' The connection Try/Finally has not been entered yet, so a connect failure
-                ' returns without calling Disconnect.
+                ' returns without calling Disconnect. A failure after connecting disconnects here.
                 goMouse.Done()
+                If bConnected Then m_api.Disconnect()
 
                 goProcess.ProcessMajor = ex.Message
 
