@@ -70,7 +70,7 @@ Public Class frmAddMarketScansGroup
         Try
 
             ' A name of only spaces counts as empty and keeps the form open.
-            If txtGroupName.Text.Trim() = String.Empty Then
+            If Me.DialogResult = System.Windows.Forms.DialogResult.OK AndAlso txtGroupName.Text.Trim() = String.Empty Then
                 MsgBox(TL("Please Enter a Group Name"), MsgBoxStyle.Exclamation, "No Group Name")
                 e.Cancel = True
                 Exit Sub
