@@ -57,9 +57,11 @@ Public Class frmAdminMessage
         Dim sNatErrInfo As String = String.Empty
         Try
 
-            Dim o As System.Drawing.Graphics = Me.CreateGraphics()
-            ' Measuring "000" leaves room for a three-digit count at the bottom-right corner.
-            Dim osize As System.Drawing.SizeF = o.MeasureString("000", Me.Font)
+            Dim osize As System.Drawing.SizeF
+            Using o As System.Drawing.Graphics = Me.CreateGraphics()
+                ' Measuring "000" leaves room for a three-digit count at the bottom-right corner.
+                osize = o.MeasureString("000", Me.Font)
+            End Using
 
             lblElapsed.Left = CInt(Me.ClientRectangle.Width - osize.Width)
             lblElapsed.Top = CInt(Me.ClientRectangle.Height - osize.Height)
