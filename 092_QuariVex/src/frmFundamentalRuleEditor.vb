@@ -279,6 +279,7 @@ Public Class frmFundamentalRuleEditor
                 mfrmSaveAsDlg.Initialize(oFormulaMgr.GetDefaultName("NewCriteria"), oFormulaMgr.GetAllNames())
                 mfrmSaveAsDlg.AddValidationSettings(oFormulaMgr.ValidationPattern, "The new name must consist of one letter followed by alphanumeric characters or underscores.")
                 mfrmSaveAsDlg.ShowDialog()
+                mfrmSaveAsDlg.Dispose()
                 mfrmSaveAsDlg = Nothing
             End If
             ofrmSaveToLibrary.Dispose()
@@ -351,6 +352,7 @@ Public Class frmFundamentalRuleEditor
             mfrmSaveAsDlg.Initialize(oFormulaMgr.GetDefaultName("NewCriteria"), oFormulaMgr.GetAllNames())
             mfrmSaveAsDlg.AddValidationSettings(oFormulaMgr.ValidationPattern, "The new name must consist of one letter followed by alphanumeric characters or underscores.")
             mfrmSaveAsDlg.ShowDialog()
+            mfrmSaveAsDlg.Dispose()
             mfrmSaveAsDlg = Nothing
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, True)
@@ -366,8 +368,6 @@ Public Class frmFundamentalRuleEditor
             Dim oFormulaMgr As VTVBA110.CNamedFormulaMgr = VTVBA110.CNamedFormulaMgr.GetInstance()
             Dim eResult As DialogResult
 
-            CurrentCriteriaRule.Name = sSelectedName
-
             ' The Save As dialog reports a name that already exists; the user must confirm
             ' replacing it.
             If bIsOverriding Then
@@ -379,6 +379,8 @@ Public Class frmFundamentalRuleEditor
                     Me.mfrmSaveAsDlg.Focus()
                     Exit Sub
                 End If
+
+                CurrentCriteriaRule.Name = sSelectedName
 
                 If Not oExistingRule Is Nothing Then
                     ' A technical rule is deleted and re-added as a saved rule rather than updated
@@ -397,6 +399,7 @@ Public Class frmFundamentalRuleEditor
                     End If
                 End If
             Else
+                CurrentCriteriaRule.Name = sSelectedName
                 oCriteriaLibrary.AddSavedRule(sSelectedName, CurrentCriteriaRule)
             End If
 
