@@ -17,16 +17,18 @@ Public Class frmNSMessageBox
          frmBox.lblMessage.Text = sMessage
 
          'Show the correct image.  Note: If pic box size changes need to fix size of image as per below.
-         frmBox.picMsgIcon.Width = System.Drawing.SystemIcons.Exclamation.Width
-         frmBox.picMsgIcon.Height = System.Drawing.SystemIcons.Exclamation.Height
+         Dim oMsgIcon As System.Drawing.Icon = GetMsgIcon(nIcon)
+         frmBox.picMsgIcon.Width = oMsgIcon.Width
+         frmBox.picMsgIcon.Height = oMsgIcon.Height
          ' Match the list's image size to the icon before adding it, or the list scales it to the
          ' designer's 16x16.
-         frmBox.imgMsgIcons.ImageSize = New System.Drawing.Size(System.Drawing.SystemIcons.Exclamation.Width, System.Drawing.SystemIcons.Exclamation.Height)
-         frmBox.imgMsgIcons.Images.Add("!", System.Drawing.SystemIcons.Exclamation)
+         frmBox.imgMsgIcons.ImageSize = New System.Drawing.Size(oMsgIcon.Width, oMsgIcon.Height)
+         frmBox.imgMsgIcons.Images.Add("!", oMsgIcon)
          frmBox.picMsgIcon.Image = frmBox.imgMsgIcons.Images("!")
          nResult = frmBox.ShowDialog
          ' The ByRef flag is written only after the dialog closes normally.
          bDontAskAgain = frmBox.chkDontAskAgain.Checked
+         frmBox.Dispose()
          Return nResult
       Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeExceptionInfo)
          ' Only exceptions accepted by FilterNativeException are caught here. The filter runs
@@ -35,6 +37,15 @@ Public Class frmNSMessageBox
          ' passed it.
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & NativeExceptionInfo, False)
       End Try
+   End Function
+
+   Private Shared Function GetMsgIcon(ByVal nIcon As MessageBoxIcon) As System.Drawing.Icon
+      Select Case nIcon
+         Case MessageBoxIcon.Information : Return System.Drawing.SystemIcons.Information
+         Case MessageBoxIcon.Error : Return System.Drawing.SystemIcons.Error
+         Case MessageBoxIcon.Question : Return System.Drawing.SystemIcons.Question
+         Case Else : Return System.Drawing.SystemIcons.Exclamation
+      End Select
    End Function
 
    Protected Overrides Sub TranslateForm()
