@@ -92,8 +92,14 @@ Public Class frmOmniScan
             'do not get trampled on as users switch back and forth between different apps.
             omtxMutex = New Mutex(False, "OmniScanUI")
             ' A zero timeout polls the named mutex instead of waiting for the other editor to
-            ' close.
-            If Not omtxMutex.WaitOne(0, False) Then
+            ' close. A lock left by a process that ended without releasing it is now owned here.
+            Dim bOwned As Boolean
+            Try
+                bOwned = omtxMutex.WaitOne(0, False)
+            Catch exAbandoned As AbandonedMutexException
+                bOwned = True
+            End Try
+            If Not bOwned Then
                 ' Closed without ReleaseMutex because this process never acquired it; releasing a
                 ' mutex that isn't owned throws.
                 omtxMutex.Close()
@@ -483,8 +489,8 @@ Public Class frmOmniScan
     End Sub
 
     ''' <summary>
-    ''' Removes from the manager each group that has a top-level node, clears the tree and the
-    ''' model, then saves once. Uses moCustomListsMgr, so a static list must be loaded.
+    ''' Removes from the manager each group that has a top-level node or is in the model, clears the
+    ''' tree and the model, then saves once. Uses moCustomListsMgr, so a static list must be loaded.
     ''' </summary>
     Private Sub cmdRemoveAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRemoveAll.Click
         Dim sERROR_LOC As String
@@ -493,10 +499,18 @@ Public Class frmOmniScan
 
         Try
             Dim oNode As Node
+            Dim oGroup As CTreeGroup
 
             For Each oNode In mtreeCurrentList.Nodes
                 moCustomListsMgr.RemoveGroup(oNode.Text)
             Next
+            If mcolGroups IsNot Nothing Then
+                For Each oGroup In mcolGroups.Values
+                    If moCustomListsMgr.GroupExists(oGroup.Name) Then
+                        moCustomListsMgr.RemoveGroup(oGroup.Name)
+                    End If
+                Next
+            End If
 
             mtreeCurrentList.Nodes.Clear()
             If mcolGroups IsNot Nothing Then
@@ -519,6 +533,7 @@ Public Class frmOmniScan
         Try
             ' Delete removes the selected group or symbol, the same as Remove Selected.
             If (e.KeyCode = Keys.Delete) Then
+                If Not CheckListForEdit() Then Return
                 RemoveSelectedNode()
             End If
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOC)
@@ -603,6 +618,8 @@ Public Class frmOmniScan
             moCustomListsMgr.Save()
         Else
             System.Windows.Forms.MessageBox.Show("Group doesn't exists", "Group not Found", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            oNodeG.Nodes.Remove(nodeS)
+            Return
         End If
 
         ' Selected newly added symbol node in treeview.
@@ -886,6 +903,7 @@ Public Class frmOmniScan
             End If
 
             oRS = goSymbolListManager.DBSystemLists.GetDataReader(sSQL)
+            Try
             nColSymbol = oRS.GetOrdinal("Symbol")
             nColCountry = oRS.GetOrdinal("Country")
             nColExchange = oRS.GetOrdinal("Exchange")
@@ -947,6 +965,11 @@ Public Class frmOmniScan
                     sGROUP_NAMEPrev = sGROUP_NAME
                 End If
             End While
+            Finally
+                If oRS IsNot Nothing Then
+                    oRS.Close()
+                End If
+            End Try
 
             'only add if we have at least 1 symbol in the misc group
             If (oGroup_Misc.Count <> 0) Then
@@ -1116,7 +1139,7 @@ Public Class frmOmniScan
                     End If
 
                     ' Test if list contains symbols with decimal values.
-                    hasNoDecimals = CBool(Not ((oSymbol.Value - Math.Floor(oSymbol.Value)) = 0))
+                    hasNoDecimals = hasNoDecimals OrElse CBool(Not ((oSymbol.Value - Math.Floor(oSymbol.Value)) = 0))
 
                     If (isValueBoolean And hasNegativeValues And hasNoDecimals) Then
                         Exit For
@@ -1193,13 +1216,15 @@ Public Class frmOmniScan
                     oNodeG.Text = oGroup.Name
                     oNodeG.Name = oGroup.Name
                     oNodeG.DataKey = oGroup.Name
-                    oNodeG.Tag = oGroup
+                    oNodeG.Tag = mcolGroups(oGroup.Name)
 
                     oCell = New Cell
                     oCell.Text = oGroup.Count.ToString
                     oNodeG.Cells.Add(oCell)
 
                     mtreeCurrentList.Nodes.Add(oNodeG)
+                Else
+                    oNodeG.Cells(1).Text = oGroup.Count.ToString
                 End If
 
                 'create the Symbol node
