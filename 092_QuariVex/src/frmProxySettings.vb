@@ -54,8 +54,8 @@ Friend Class frmProxySettings
         nProxyPort = CInt(sPortText)
         nProxyType = CProxySettings.ProxyTypeFromString(Me.cmbProxyType.Text)
         sProxyLogin = Me.txtProxyUserID.Text.Trim()
-        ' The password is trimmed like the other fields, so leading and trailing spaces are lost.
-        sProxyPassword = Me.txtProxyPassword.Text.Trim()
+        ' The password is not trimmed like the other fields, so leading and trailing spaces are kept.
+        sProxyPassword = Me.txtProxyPassword.Text
     End Sub
 
     Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
@@ -107,8 +107,8 @@ Friend Class frmProxySettings
             MsgBox(ZenveLor.modLocalize.TL("The proxy port needs to be a numeric value!"), MsgBoxStyle.Exclamation)
         Else
             nPort = CInt(Me.txtProxyPort.Text)
-            ' Zero passes this check; only negative values are rejected.
-            If nPort < 0 Then
+            ' Negative values, values above 65535 and, while the proxy is enabled, zero are rejected.
+            If nPort < 0 OrElse nPort > 65535 OrElse (nPort = 0 AndAlso Me.chkEnabled.Checked) Then
                 MsgBox(ZenveLor.modLocalize.TL("The proxy port needs to be a positive number!"), MsgBoxStyle.Exclamation)
             Else
                 'If we are enabled, then validate the other inputs
