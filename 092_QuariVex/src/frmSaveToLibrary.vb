@@ -183,6 +183,7 @@ Public Class frmSaveToLibrary
                                     TL("OmniScan Criteria Library"), _
                                     MessageBoxButtons.OK, _
                                     MessageBoxIcon.Exclamation)
+                    Exit Sub
 
                 End If
 
@@ -265,8 +266,8 @@ Public Class frmSaveToLibrary
 
         Try
 
-            ' At 60 characters every further typed character is discarded with a beep.
-            If Me.txtSaveAs.Text.Length >= RULENAME_MAXLENGTH Then
+            ' At 60 characters, less any selected text, every further typed character is discarded with a beep.
+            If Me.txtSaveAs.Text.Length - Me.txtSaveAs.SelectionLength >= RULENAME_MAXLENGTH AndAlso Not Char.IsControl(e.KeyChar) Then
                 e.Handled = True
                 Beep()
             End If
