@@ -333,7 +333,7 @@ Partial Public Class frmSelectSymbolList
             ' A double-click always returns a single-element array.
             ReDim moSelectedLists(0)
 
-            If lvSymbolLists.SelectedItems.Item(0) Is Nothing Then Return
+            If lvSymbolLists.SelectedItems.Count = 0 Then Return
             If mcolAllSymbolLists.ContainsKey(lvSymbolLists.SelectedItems.Item(0).Text) Then
                 moSelectedLists(0) = CType(mcolAllSymbolLists.Item(lvSymbolLists.SelectedItems.Item(0).Text), CSymbolList)
             End If
