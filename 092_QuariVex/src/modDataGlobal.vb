@@ -140,10 +140,12 @@ Public Module modDataGlobal
 
             TraceInfo("Reseting previous initialization...")
             ' Terminate if already initialized...
+            Dim sProfileDatabase As String = gsProfileDatabase
             TerminateOmniScans()
             TraceInfo("Previous initialization reset successfull.")
 
             If bEnable Then
+                gsProfileDatabase = sProfileDatabase
 
                 TraceInfo("Initializing OmniData cache...")
                 InitializeCache(nSymbolType)
