@@ -163,6 +163,7 @@ Public Module modGeneral
             '--- Must be configured to use an index file
             If Len(Dir(vVendorsFile)) > 0 Then
                 Call moTranslation.InitDatabase(vVendorsFile)
+                mnTranslation = 1
             Else
                 '--- invalid configuration
                 mnTranslation = 0
@@ -433,8 +434,7 @@ Public Module modGeneral
 
         Try
             ' The counter is raised atomically, so each call moves the shared value up by one.
-            Threading.Interlocked.Increment(mnConnectionHandle)
-            GetConnectionHandle = mnConnectionHandle
+            GetConnectionHandle = Threading.Interlocked.Increment(mnConnectionHandle)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sOtherStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOtherStack, False)
