@@ -275,7 +275,11 @@ Public Module modGroupCalculations
 		' One slot per calendar day, inclusive. For example, Jan 1 to Jan 10 gives DateDiff 9,
 		' which means 10 slots. At most one bar per date is stored, so this is enough. The arrays
 		' are trimmed after the loop.
-		nNumDays = CInt(DateDiff(DateInterval.Day, dMinDate, dMaxDate))
+		If dMinDate <= dMaxDate Then
+			nNumDays = CInt(DateDiff(DateInterval.Day, dMinDate, dMaxDate))
+		Else
+			nNumDays = -1
+		End If
 
 		ReDim Preserve atGroupBars(nNumDays), adDivisors(nNumDays), atMarketCap(nNumDays), atMarketCapChange(nNumDays)
 
@@ -314,7 +318,7 @@ Public Module modGroupCalculations
 
 				If nNumBars > 0 Then
 					CalculateCapChange(colActiveSymbols, _
-										Nothing, _
+										colPriorSymbols, _
 										adActiveShares, _
 										adPriorActiveShares, _
 										atActiveMarketCap, _
@@ -703,8 +707,8 @@ Public Module modGroupCalculations
 					' Only symbols whose share count changed add to the change. For example, 1,000
 					' shares at 50 (50,000) going to 1,200 shares at 50 (60,000) adds 10,000.
 					If adActiveShares(i) <> adPriorShares(nPriorIndex) Then
-						dDelta = atActiveCap(i).dCapClose - _
-								   atPriorCap(nPriorIndex).dCapClose
+						dDelta = (adActiveShares(i) - adPriorShares(nPriorIndex)) * _
+								   (atPriorCap(nPriorIndex).dCapClose / adPriorShares(nPriorIndex))
 						' A negative delta is stored in dCapRemoved as a positive amount. For
 						' example, a delta of -5,000 adds 5,000 to dCapRemoved.
 						If dDelta > 0 Then
@@ -1133,7 +1137,11 @@ Public Module modGroupCalculations
 		For n = 0 To nNumSymbols - 1
 
 			' The arrays must be sorted by date. The search relies on CompareTo accepting a Date.
-			nBarIndex = Array.BinarySearch(aatCapData(n), dBarDate)
+			If aatCapData(n) Is Nothing Then
+				nBarIndex = -1
+			Else
+				nBarIndex = Array.BinarySearch(aatCapData(n), dBarDate)
+			End If
 
 			If nBarIndex >= 0 Then
 				tCapTotal.Add(aatCapData(n)(nBarIndex))
