@@ -200,7 +200,7 @@ Public Module modPrilaVikStorage
 					Return enuSymbolType.enuSymbolTypeOptionableEquityV2
 
 				Case "COMMODITIES"
-					Return enuSymbolType.enuCurrency
+					Return enuSymbolType.enuSymbolTypeCommodity
 
 				Case "GROUPS", "SECTORS"
 					Return enuSymbolType.enuSymbolTypeGroup
