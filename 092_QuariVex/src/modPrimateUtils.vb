@@ -68,7 +68,7 @@ Public Module modPrimateUtils
       modPrilaVikStorage.ParseFutureContract(sSymbol, sBase, sMonthCode, sYear)
       ' sYear(1) is the second character of the year, so "08" contributes "8". The year text must
       ' have at least two characters.
-      Return sBase & sMonthCode & CStr(sYear(1))
+      Return sBase & sMonthCode & "." & CStr(sYear(1))
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       'Let the native code handle any exceptions...
