@@ -245,8 +245,8 @@ Friend Module modSplitUtils
       atSubArray = atBarData
     Else
       'Working with a segment of the array
-      ReDim atSubArray(nNumRec - 1)
-      Array.Copy(atBarData, nStartRec, atSubArray, 0, nNumRec)
+      ReDim atSubArray(Math.Min(nNumRec, atBarData.Length - nStartRec) - 1)
+      Array.Copy(atBarData, nStartRec, atSubArray, 0, atSubArray.Length)
     End If
 
     ' A positive result means the gap at the split date already matches adjusted prices, so
@@ -261,10 +261,10 @@ Friend Module modSplitUtils
       If i >= atBarData.Length Then Exit For
       If atBarData(i).dDate >= dSplitDate Then Exit For
       If bDividends Then
-        atBarData(i).tQuote.fOpen += fSplitRatio
-        atBarData(i).tQuote.fHigh += fSplitRatio
-        atBarData(i).tQuote.fLow += fSplitRatio
-        atBarData(i).tQuote.fClose += fSplitRatio
+        atBarData(i).tQuote.fOpen -= fSplitRatio
+        atBarData(i).tQuote.fHigh -= fSplitRatio
+        atBarData(i).tQuote.fLow -= fSplitRatio
+        atBarData(i).tQuote.fClose -= fSplitRatio
       Else
         atBarData(i).tQuote.fOpen *= fSplitRatio
         atBarData(i).tQuote.fHigh *= fSplitRatio
@@ -461,7 +461,7 @@ Friend Module modSplitUtils
 
     For i = atBarData.Length - 1 To 1 Step -1
       ' Bars with a zero close are skipped.
-      If atBarData(i).tQuote.fClose <> 0.0F Then
+      If atBarData(i).tQuote.fClose <> 0.0F AndAlso atBarData(i - 1).tQuote.fClose <> 0.0F Then
         ' A ratio of 1.0 reduces each test to the plain change from bar i-1 to bar i. All four
         ' prices must move by at least fErrorMargin; 100 to 50, for example, is a 50% drop. With
         ' bDividend True every test returns -1, so no dividend is ever found.
