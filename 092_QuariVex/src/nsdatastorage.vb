@@ -152,6 +152,7 @@ Public Class CSymbolSplit : Implements IComparable
       Dim sNativeErrDesc As String = String.Empty
 
       Try
+         If atSplits Is Nothing Then Return False
          For Each tSplit As TypeSplit In atSplits
             If tSplit.dDate.Date = dDate.Date Then
                ' Only the date part is compared, and ratios are rounded to 3 places first. For
@@ -172,6 +173,7 @@ Public Class CSymbolSplit : Implements IComparable
       Dim sNativeErrDesc As String = String.Empty
 
       Try
+         If atSplits Is Nothing Then Return False
          For Each tSplit As TypeSplit In atSplits
             If tSplit.dDate.Date = dDate.Date Then
                Contains = True
@@ -190,6 +192,7 @@ Public Class CSymbolSplit : Implements IComparable
       Try
          Dim tTempSplit As TypeSplit
 
+         If atSplits Is Nothing Then Return False
          For Each tTempSplit In atSplits
             If tTempSplit.dDate.Date = dDate.Date Then
                ' The same calendar date appearing twice raises an error. By then tSplit already
@@ -418,7 +421,7 @@ Public Class CSymbolSplit : Implements IComparable
          ' The destination gets a new array sized to the count. TypeSplit is a structure, so the
          ' records are copied by value and the two lists do not share entries.
          ReDim oDst.atSplits(nNumSplits - 1)
-         atSplits.CopyTo(oDst.atSplits, 0)
+         If atSplits IsNot Nothing Then atSplits.CopyTo(oDst.atSplits, 0)
          oDst.nNumSplits = nNumSplits
       Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrDesc)
          LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrDesc, False)
