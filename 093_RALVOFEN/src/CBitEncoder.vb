@@ -48,7 +48,7 @@ Public Class CBitEncoder
         moStream = New IO.MemoryStream(nMaxSize)
         moWrite = New IO.BinaryWriter(CType(moStream, IO.Stream))
       Catch ex As Exception
-        moWrite.Close()
+        If moWrite IsNot Nothing Then moWrite.Close()
         mbHasError = True
       End Try
       Exit Sub
@@ -191,7 +191,7 @@ Public Class CBitEncoder
         moStream = New IO.MemoryStream(aByte)
         moRead = New IO.BinaryReader(CType(moStream, IO.Stream))
       Catch ex As Exception
-        moRead.Close()
+        If moRead IsNot Nothing Then moRead.Close()
         mbHasError = True
       End Try
       Exit Sub
