@@ -149,7 +149,7 @@ Continue1:
 
         nItemCount = nItemCount + 1
         fMeanX = fMeanX + nX
-        fSSx = fSSx + nX * nX
+        fSSx = fSSx + CDbl(nX) ^ 2
         fMeanY = fMeanY + fY
         fSSy = fSSy + fY * fY
         fSSxy = fSSxy + nX * fY
