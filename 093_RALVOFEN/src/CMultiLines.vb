@@ -730,11 +730,11 @@ Public Class CMultiLines
             Dim nLineCount As Integer
             Dim nStringCount As Integer
             Dim oReader As System.IO.BinaryReader
-            Dim oStream As New System.IO.MemoryStream(oDYObj)
+            Dim oStream As New System.IO.MemoryStream(If(oDYObj, New Byte() {}))
             oReader = New System.IO.BinaryReader(oStream)
             Try
                 Dim j As Integer
-                If oDYObj Is Nothing Or oDYObj.Length < 1 Then
+                If oDYObj Is Nothing OrElse oDYObj.Length < 1 Then
                     bError = True
                 Else
                     ' Get line count
@@ -777,7 +777,7 @@ Public Class CMultiLines
                     Next
 
                     ' Strings
-                    nOldStringCount = oReader.ReadInt16()
+                    nOldStringCount = If(bError, 0, oReader.ReadInt16())
                     nStringCount = nOldStringCount - 1
                     nIndex += 1
 
@@ -790,7 +790,7 @@ Public Class CMultiLines
                         mafYStr(nNumSeries) = oReader.ReadSingle()
                         manFontIndex(nNumSeries) = oReader.ReadInt16()
                         nNumPoints = oReader.ReadInt16()
-                        masStr(nNumSeries) = New String(oReader.ReadChars(nNumPoints))
+                        masStr(nNumSeries) = oReader.ReadString()
                         If manXStr(nNumSeries) = -1 Then
                             bError = True
                             Exit For
