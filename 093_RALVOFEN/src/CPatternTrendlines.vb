@@ -393,7 +393,7 @@ Public Class CPatternTrendlines
             ' nStartRec and nEndRec must be the range the blob was encoded with, since the stored
             ' offsets are relative to nStartRec.
             Dim oBlob As CPatternTrendlines.CBlob = CBlob.DecodeBlob(tResult.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-            If oBlob.bHasError = True Then Exit Sub
+            If oBlob Is Nothing OrElse oBlob.bHasError = True Then Exit Sub
 
             DrawPatternLines(oBlob, nStartRec, nEndRec, tResult.nDirection, tResult.nType, oLines, oData, oIndicatorLib)
             oLines.PlotPriceMultiLine(manLineColor, manLineStyle, manLineWidth, oPlot)
@@ -900,7 +900,7 @@ Public Class CPatternTrendlines
                 If oBlob.bHasError = False And nMinDistance >= ParameterValue(enuPARMS.enuParmMinDistPnts) _
                         And nMaxDistance <= ParameterValue(enuPARMS.enuParmMaxDistPnts) _
                         And bSlopeOK Then
-                    AddNewPattern(nSlopeSign, sName, sSlopeSign, sNumPivots, sKey, PatternDescription(sKey), _
+                    AddNewPattern(nSlopeSign, sType, sSlopeSign, sNumPivots, sKey, PatternDescription(sKey), _
                                   Me.msName, tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec, _
                                   enuPatternType.enuPatternExpired, CType(0, enuSignalSign), oBlob, abBlob, slPatternData, _
                                   oTLData.oDP, fMeasure, mnPatternsToReturn, nMinDistance, nMaxDistance)
