@@ -1384,7 +1384,6 @@ Public Class CTrendline
                         ' Skipped-pivot test: the new line must lie at or beyond the skipped pivot
                         ' on the outer side, so for highs at or above it.
                         If nNdxFitError = 0 OrElse (CLeastSquares.Value(afCoefA, afCoefB, nNdxFitError) - afDataSelection(nNdxFitError)) * mnDataSign >= 0 Then
-                            nNdxFitError = 0
                             ' Coefficients are replaced only by a fit that passes.
                             mfCoefB = afCoefB
                             mfCoefA = afCoefA
