@@ -1626,7 +1626,7 @@ Public Module modPatternUtils
                 If nTerm <> -1 Then bMatch = bMatch And atPatternData(nI).nTerm = nTerm
                 If sPatternCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sPatternCode = sPatternCode
                 If sSlopeCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sSlopeCode = sSlopeCode
-                If sTimeCode IsNot Nothing Then bMatch = bMatch And Not (atPatternData(nI).sTimeCode = sTimeCode)
+                If sTimeCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sTimeCode = sTimeCode
                 If bMatch Then Return True
             Next nI
 
