@@ -45,7 +45,7 @@ Module modStops
         
         ' The coordinate arrays get one slot more than the larger upper bound. The real count is
         ' kept in nNumCoordinates from here on.
-        Dim nNumCoordinates As Integer = CShort(IIf(UBound(anBuy) > UBound(anSell), UBound(anBuy), UBound(anSell)))
+        Dim nNumCoordinates As Integer = CInt(IIf(UBound(anBuy) > UBound(anSell), UBound(anBuy), UBound(anSell)))
         
         Dim anStepIndex(nNumCoordinates) As Integer
         Dim afStepValue(nNumCoordinates) As Single
