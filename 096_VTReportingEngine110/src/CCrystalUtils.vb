@@ -27,6 +27,7 @@ Friend Class CCrystalUtils
 
         If bModal Then
           Call oForm.ShowDialog()
+          Call oForm.Dispose()
         Else
           Call oForm.Show()
           ' Only the non-modal form is returned, so the caller can keep a reference to it. After a
