@@ -164,7 +164,9 @@ Partial Public Class CEquity
                 bSuccess = FilterPortfolioOrders(oParameters, dMinDate, dMaxDate, aoAllEquityOrders, aoEquityOrders)
                 ' The account path groups trades by symbol, replacing the empty collection made
                 ' above. The other paths fill it during GetEquityOrders.
-                colTradesByTradeID = CreateTradesByID(aoEquityOrders)
+                If aoEquityOrders IsNot Nothing Then
+                    colTradesByTradeID = CreateTradesByID(aoEquityOrders)
+                End If
 
 
             Case enuSymbolSource.enuSymbol
@@ -374,6 +376,7 @@ Partial Public Class CEquity
                                 m = 0
                                 ' adLegLastOrder is indexed by nLegID, so every leg ID in a trade
                                 ' plan must be below half its step count.
+                                If oOrder.aoOrderTradePlan Is Nothing Then Continue For
                                 ReDim anLegIDs(CInt(oOrder.aoOrderTradePlan.Length / 2 - 1))
                                 ReDim adLegLastOrder(CInt(oOrder.aoOrderTradePlan.Length / 2 - 1))
                                 For i = 0 To anLegIDs.Length - 1
@@ -468,6 +471,7 @@ Partial Public Class CEquity
                                             If (oOrder.aoOrderTradePlan(k).nLegID = oOrder.aoOrderTradePlan(j).nLegID) Then
                                                 aoOrders(lCurLegPosition).fPreviousPrice = oOrder.aoOrderTradePlan(k).fPrice
                                                 aoOrders(lCurLegPosition).fPreviousExchangeRate = oOrder.aoOrderTradePlan(k).fExchangeRate
+                                                Exit For
                                             End If
                                         Next
                                     End If
@@ -529,7 +533,7 @@ Partial Public Class CEquity
             'If it already exists add it to that trade ot trades
             If colOpenTrades.ContainsKey(tCurOrder.sSymbol) Then
                 aoExistingTrades = colOpenTrades.Item(tCurOrder.sSymbol)
-                miTradeID = aoExistingTrades(0).nTradeID
+                miTradeID = colTradesByID.Keys(colTradesByID.IndexOfValue(aoExistingTrades))
                 ' ReDim Preserve makes a new array, so both collections are updated to the grown
                 ' array below.
                 ReDim Preserve aoExistingTrades(0 To aoExistingTrades.Length)
@@ -721,6 +725,7 @@ Partial Public Class CEquity
 
             'If this is an optimization pass (indicators loaded) build the name
             If bOptimize = True Then
+                sParamList = ""
                 For i As Integer = 0 To nNumParams - 1
                     sParamList &= CStr(afCur(i)) & ","
                 Next i
@@ -770,7 +775,7 @@ Partial Public Class CEquity
                     ' float drift leaves just past the max is still tried. With min 0.1, max 0.5
                     ' and inc 0.1, five values run even if the last sums to 0.50000006, since
                     ' anything up to about max*1.0001 passes.
-                    Do While ((fVoltemp - afMax(nParNum)) / afMax(nParNum) < 0.0001)
+                    Do While ((fVoltemp - afMax(nParNum)) <= 0.0001 * Math.Max(Math.Abs(afMax(nParNum)), Math.Abs(afInc(nParNum))))
                         ' Add value
                         afCur(nParNum) = fVoltemp
 
