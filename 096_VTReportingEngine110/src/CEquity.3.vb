@@ -356,6 +356,8 @@ Partial Public Class CEquity
         If Not oEquity.aoEntryDetails Is Nothing AndAlso oEquity.aoEntryDetails.Length > 0 Then
             ' This is an upper bound only; the array is trimmed to the closed trades afterwards.
             ReDim aoTrades(oEquity.aoEntryDetails.Length - 1)
+            mnLegID = 0
+            mnPrevTradeID = 0
             For nTradeIndex = 0 To oEquity.aoEntryDetails.Length - 1
                 ' Rows with these actions are not grouped into trades. ToUpper makes the test
                 ' case-insensitive.
@@ -437,7 +439,7 @@ Partial Public Class CEquity
                     j += 1
                     nTrades = 1
                 Else
-                    aoTradesCompact(j) = aoTrades(i)
+                    aoTradesCompact(j) = aoTrades(i - 1)
                     j += 1
                 End If
             Else
@@ -453,7 +455,7 @@ Partial Public Class CEquity
                 aoTrades(i - (nTrades - k)).CopyTradeIntoLeg(aoTradesCompact(j).aoLegs(k))
             Next
         Else
-            aoTradesCompact(j) = aoTrades(i)
+            aoTradesCompact(j) = aoTrades(i - 1)
         End If
         If j > 0 AndAlso j < aoTradesCompact.Length - 1 Then ReDim Preserve aoTradesCompact(j)
         CompactTradesForMultipleLegs = aoTradesCompact
