@@ -477,6 +477,7 @@ Partial Public Class CEquity
                 If Not bFirst Then
                     dblMinSizeShares = Math.Abs(oTrade.dblTotalShares)
                     dblMinSizeDollar = Math.Abs(oTrade.dblTotalInvest)
+                    bFirst = True
                 End If
                 dblSumSizeShares = dblSumSizeShares + Math.Abs(oTrade.dblTotalShares)
                 dblSumSizeDollar = dblSumSizeDollar + Math.Abs(oTrade.dblTotalInvest)
