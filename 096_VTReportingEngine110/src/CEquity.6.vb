@@ -438,6 +438,7 @@ Partial Public Class CEquity
             GetDP = DirectCast(oDPManager.GetDataReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing, nPeriodicity, nCompression, False, oRTData), CNSDPBase)
             If GetDP Is Nothing Then
                 ' This is a workaround to deal with EOD streams
+                goProcess.ProcessMajor = sTrailer
                 Return Nothing
             End If
 
