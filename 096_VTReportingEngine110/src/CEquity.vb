@@ -428,10 +428,11 @@ Partial Public Class CEquity
                     ReDim aoEquityStats(colMethods.Count - 1)
                     Dim i As Integer
                     Dim oMethod As CSimulationMethodBase
-                    Dim oReader As BinaryReader
+                    Dim oReader As BinaryReader = Nothing
                     ' Seek works only on a table-type recordset, with Index set before the
                     ' first Seek.
                     Dim oRS As Recordset = oResultsDB.OpenRecordset(SIMULATION_RESULTS_TABLE, RecordsetTypeEnum.dbOpenTable)
+                    Try
                     oRS.Index = "Simulation_Results_Seek"
 
                     ' Rows are matched to methods by method Name, so index i of both output
@@ -456,7 +457,10 @@ Partial Public Class CEquity
                             End If
                         End If
                     Next i
-                    oRS.Close()
+                    Finally
+                        If oReader IsNot Nothing Then oReader.Close()
+                        oRS.Close()
+                    End Try
                     ' Returns the method count, not the number of rows found. Callers must
                     ' check each entry for data.
                     LoadEquityResults = colMethods.Count
@@ -576,12 +580,15 @@ Partial Public Class CEquity
             oParameters = Nothing
 
             'save the simulation parameters to the DB
-            If dtSimulationParameters IsNot Nothing Then
-                Call oConnection.Open()
-                Call SaveSimulationParameters(oConnection, dtSimulationParameters)
-                Call oConnection.Close()
+            Try
+                If dtSimulationParameters IsNot Nothing Then
+                    Call oConnection.Open()
+                    Call SaveSimulationParameters(oConnection, dtSimulationParameters)
+                    Call oConnection.Close()
+                End If
+            Finally
                 Call oConnection.Dispose()
-            End If
+            End Try
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrNativeStackInfo, False)
         End Try
