@@ -608,6 +608,8 @@ Partial Public Class COrders
 
             oOrders.DeleteAllOrders()
 
+            ' The helper shares this instance's database, so its filter link must stay.
+            oOrders.moDBResults = Nothing
             oOrders.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -745,7 +747,7 @@ Partial Public Class COrders
         Dim bWriteHeader As Boolean
         Dim i As Integer
         Dim oOrderData As COrderData
-        Dim oOut As System.IO.StreamWriter
+        Dim oOut As System.IO.StreamWriter = Nothing
         Dim sLine As String
         Dim oSettings As TypeAnalyzeSettings
 
@@ -785,6 +787,8 @@ Partial Public Class COrders
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oOut IsNot Nothing Then oOut.Close()
         End Try
     End Sub
 
@@ -1219,6 +1223,7 @@ Partial Public Class COrders
                 If bForceAll Then
                     DeleteAllOrders()
                 End If
+                rsDynamicSymbols.Close()
                 goProcess.ProcessMajor = TL("Dynamic Scans analysis completed.")
                 Exit Sub
             End If
@@ -1248,6 +1253,8 @@ Partial Public Class COrders
                 oProgressForm.Close()
 
             End Using
+
+            rsDynamicSymbols.Close()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -1303,9 +1310,10 @@ Partial Public Class COrders
             oSymbolData.aoOrders = aoOrdersNew
 
             'saving changes in database
+            moSymbolMgr.SetSymbolInfo(oSymbolData.sSymbol, oSymbolData.sCountry, oSymbolData.sExchange, oSymbolData.nSymbolType, oPeriod.Periodicity, oPeriod.Compression)
             SaveOrderData(oSymbolData)
 
-            oProgressForm.UpdateProgress(progressStartPosition + CInt(dProcessSlice * (nSymbolIndex / maoOrderData.Length)))
+            oProgressForm.UpdateProgress(progressStartPosition + CInt(100 * dProcessSlice * ((nSymbolIndex + 1) / maoOrderData.Length)))
             ' DoEvents lets the progress form repaint and register a cancel click while this
             ' loop runs.
             System.Windows.Forms.Application.DoEvents()
@@ -3498,7 +3506,7 @@ ExitProc:
                     ' -1- Checking is (.nStep, .nlegID) is already added into array anQuantity
                     If anQuantity(nStep) IsNot Nothing Then
                         ' If yes then adding TP(nTPIndex).Quantity into a (.nStep, .nlegID) item
-                        If nStep > 0 AndAlso anQuantity(nStep - 1) IsNot Nothing Then
+                        If nStep > 0 AndAlso anQuantity(nStep - 1) IsNot Nothing AndAlso GetOrderTradeplanIndexByStepAndLegId(aoOrderTradePlan, nStep, nLegID) = nTPIndex Then
                             anQuantity(nStep)(nLegID) += anQuantity(nStep - 1)(nLegID)
                         End If
                         anQuantity(nStep)(nLegID) += aoOrderTradePlan(nTPIndex).fQuantity
@@ -3556,7 +3564,7 @@ ExitProc:
                         ' -1- Checking is (.nStep, .nlegID) is already added into array anQuantity
                         If anQuantity(nStep) IsNot Nothing Then
                             ' If yes then adding TP(nTPIndex).Quantity into a (.nStep, .nlegID) item
-                            If nStep > 0 Then
+                            If nStep > 0 AndAlso GetOrderTradeplanIndexByStepAndLegId(aoOrderTradePlan, nStep, nLegID) = nTPIndex Then
                                 ' The previous row is read here without a check. Every step
                                 ' below a step that has entries must itself have at least one
                                 ' entry.
@@ -3778,11 +3786,8 @@ ExitProc:
                     If oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then
                         nTotalValue += oDP.High(i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     Else
-                        ' The option contract is looked up once, for the first non-main leg
-                        ' met, and reused for every later non-main leg and bar.
-                        If oOptionContract Is Nothing Then
-                            oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
-                        End If
+                        ' The option contract is looked up for each non-main leg.
+                        oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
                         nTotalValue += oOptionContract.HistHigh(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     End If
                 Next nLeg
@@ -3911,9 +3916,7 @@ ExitProc:
                     If oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then
                         nTotalValue += oDP.Low(i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     Else
-                        If oOptionContract Is Nothing Then
-                            oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
-                        End If
+                        oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
                         nTotalValue += oOptionContract.HistLow(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     End If
                 Next nLeg
@@ -4047,7 +4050,7 @@ ExitProc:
                                                                  ByVal nLegID As Integer) As Integer
         Dim i As Integer
         For i = 0 To aoOrderTradeplan.Length - 1
-            If aoOrderTradeplan(i).nLegID = nLegID AndAlso aoOrderTradeplan(i).nStep = nStep Then Return i
+            If aoOrderTradeplan(i) IsNot Nothing AndAlso aoOrderTradeplan(i).nLegID = nLegID AndAlso aoOrderTradeplan(i).nStep = nStep Then Return i
         Next
         Return -1
     End Function
