@@ -128,8 +128,8 @@ Public Class CPerformanceDetail
     End Sub
 
     ''' <summary>
-    ''' Has no Nothing guards, so it needs Initialize to have returned True. The rows are appended
-    ''' to whatever the tables already hold.
+    ''' Has no Nothing guards, so it needs Initialize to have returned True. The tables are cleared
+    ''' and refilled first.
     ''' </summary>
     Public Sub GetReportData(ByVal oSFData As ZenveLor.CSFData)
         Dim sNativeInfo As String = String.Empty
@@ -181,8 +181,7 @@ Public Class CPerformanceDetail
     End Function
 
     ''' <summary>
-    ''' Appends all-symbol rows without clearing the tables. Calling this after another fill leaves
-    ''' more than one row per table.
+    ''' Clears the tables and fills them with all-symbol rows, so each table holds one row.
     ''' </summary>
     Private Sub GenerateStrategyDetail(ByVal bPrint As Boolean)
         Dim oReport As CReportPerformanceDetail
@@ -213,9 +212,14 @@ Public Class CPerformanceDetail
 
     ''' <summary>
     ''' Adds one row to each of the six tables, backtest then forward-test, for longs, shorts and
-    ''' both. Nothing is cleared first.
+    ''' both. Every table is cleared first.
     ''' </summary>
     Private Sub SetupStrategyDetails()
+        Dim oTable As DataTable
+
+        For Each oTable In moStats.Tables
+            oTable.Rows.Clear()
+        Next
 
         Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Longs"), ZenveLor.enuTradeTypes.enuLongs, True, "")
         Call AddStatsRow(moStats.Tables("BT_Perf_Detail_Shorts"), ZenveLor.enuTradeTypes.enuShorts, True, "")
@@ -239,6 +243,7 @@ Public Class CPerformanceDetail
         sSymbols = moOrders.GetSymbols(mnPeriodicity, mnCompression)
         Call frmSym.Initialize(Me, sSymbols)
         frmSym.ShowDialog()
+        frmSym.Dispose()
     End Sub
 
     ''' <summary>
