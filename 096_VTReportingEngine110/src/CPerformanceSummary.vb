@@ -196,6 +196,12 @@ Public Class CPerformanceSummary
 
         '***Generate this report
         Dim oReport As New CReportPerformanceSummary()
+        Dim oTable As DataTable
+
+        'Clear each of the tables
+        For Each oTable In moStats.Tables
+            oTable.Rows.Clear()
+        Next oTable
 
         '***Generate the report
         Call SetupStrategySummary()
@@ -234,6 +240,7 @@ Public Class CPerformanceSummary
         ' until it closes.
         oSymbolReport.Initialize(Me, asSymbols)
         oSymbolReport.ShowDialog()
+        oSymbolReport.Dispose()
 
     End Sub
 
