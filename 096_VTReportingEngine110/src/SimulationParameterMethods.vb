@@ -476,10 +476,6 @@ Public Class CSimulationDollarToEquity
                     ' assignment.
                     GoTo Done
                 End If
-            Else
-                ' The return value is never assigned on this path, so the initial position gets 0,
-                ' not dZeroPosSize.
-                Exit Function
             End If
             dResult = dZeroPosSize
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
@@ -539,8 +535,8 @@ Done:
 End Class
 
 ''' <summary>
-''' Contract-count version of the stepped sizing. Unlike CSimulationDollarToEquity, the initial
-''' position gets dZeroPosSize, and a zero or negative stepped size is returned as is.
+''' Contract-count version of the stepped sizing. Unlike CSimulationDollarToEquity, a zero or
+''' negative stepped size is returned as is.
 ''' </summary>
 Public Class CSimulationSizeToEquity
     Inherits CSimulationMethodBase
