@@ -638,10 +638,11 @@ Public Class CThrottle_SectorSelector
                             ' Make sure that we haven't used this value before.
                             Do While srtPassList.ContainsKey(nVal)
                                 ' SortedList rejects duplicate keys, so a tied score is nudged up
-                                ' by 0.0001 until its key is free. Example: two entries scoring
+                                ' by 0.0001, or by a millionth of its size when that is larger,
+                                ' until its key is free. Example: two entries scoring
                                 ' 1.5 are stored as 1.5 and 1.5001, so the later one in input
                                 ' order sorts after the earlier one.
-                                nVal += 0.0001F
+                                nVal += Math.Max(0.0001F, Math.Abs(nVal) * 0.000001F)
                             Loop
 
                             If Not srtPassList.ContainsKey(nVal) Then
@@ -728,6 +729,11 @@ Public Class CThrottle_SectorSelector
 
                     ' Get the group from what is passed in (ex: 'QID 4000' becomes QID).
                     If sETF.Contains(" ") Then sETF = sETF.Substring(0, sETF.IndexOf(" "))
+
+                    ' Nudge a tied average up until its key is free, as in top-down ranking.
+                    Do While srtPassList2.ContainsKey(nVal)
+                        nVal += Math.Max(0.0001F, Math.Abs(nVal) * 0.000001F)
+                    Loop
 
                     ' Add it to the list.
                     If nVal > 0 AndAlso Not srtPassList2.ContainsKey(nVal) Then
