@@ -321,10 +321,10 @@ Public Class CTradeEqualizer
                             End If
                         End If
                     End If
-                    dAvgPLPercent += dWithPLPercent
+                    If oTrade.dLastPrice > 0 Then dAvgPLPercent += dWithPLPercent
                     ' dShortPLPercent holds the largest distance and dMinPLPercent the smallest.
-                    dShortPLPercent = Math.Max(dShortPLPercent, dWithPLPercent)
-                    dMinPLPercent = Math.Min(dMinPLPercent, dWithPLPercent)
+                    If oTrade.dLastPrice > 0 Then dShortPLPercent = Math.Max(dShortPLPercent, dWithPLPercent)
+                    If oTrade.dLastPrice > 0 Then dMinPLPercent = Math.Min(dMinPLPercent, dWithPLPercent)
                 End If
             Next
             dTotalFunds = dLongFunds + dShortFunds
@@ -382,7 +382,7 @@ Public Class CTradeEqualizer
         moTradeThrottle.ctlMargin.Value2Height = lTarget - nChokeTop
 
         'CHOKE METER
-        If dMaxChokePct <> dMinChokePct Then nChokeTop = CInt(moTradeThrottle.ctlChoke.MeterHeight * (1 - Math.Max(0, Math.Min(1, ((dAvgPLPercent - dMinChokePct) / (dMaxChokePct - dMinChokePct))))))
+        If dMaxChokePct <> dMinChokePct Then nChokeTop = CInt(moTradeThrottle.ctlChoke.MeterHeight * (1 - Math.Max(0, Math.Min(1, ((dAvgPLPercent - dMinChokePct) / (dMaxChokePct - dMinChokePct)))))) Else nChokeTop = moTradeThrottle.ctlChoke.MeterHeight
         ' The expected value is the average distance placed between the min and max choke labels
         ' and clamped to the meter. The guard avoids dividing by zero when the two labels are
         ' equal.
@@ -391,7 +391,7 @@ Public Class CTradeEqualizer
         ' The extremes are clamped to the labelled range before drawing.
         dShortPLPercent = Math.Min(dShortPLPercent, dMaxChokePct)
         dMinPLPercent = Math.Max(dMinPLPercent, dMinChokePct)
-        If nLongTrades + nShortTrades > 0 Then
+        If nLongTrades + nShortTrades > 0 AndAlso dMaxChokePct <> dMinChokePct Then
             'Line 1 - Short
             lTarget = CInt(moTradeThrottle.ctlChoke.MeterHeight * (dShortPLPercent - nValue) / (dMaxChokePct - dMinChokePct))
             nChokeTop = Math.Max(0, CInt(moTradeThrottle.ctlChoke.MeterHeight * (1 - Math.Max(0, Math.Min(1, ((nValue - dMinChokePct) / (dMaxChokePct - dMinChokePct)))))) - lTarget)
@@ -402,7 +402,7 @@ Public Class CTradeEqualizer
         moTradeThrottle.ctlChoke.Value1Top = nChokeTop
         moTradeThrottle.ctlChoke.Value1Height = lTarget
 
-        If nLongTrades + nShortTrades > 0 Then
+        If nLongTrades + nShortTrades > 0 AndAlso dMaxChokePct <> dMinChokePct Then
             'Line 2 - With PL %
             nChokeTop = CInt(moTradeThrottle.ctlChoke.MeterHeight * (1 - Math.Max(0, Math.Min(1, ((nValue - dMinChokePct) / (dMaxChokePct - dMinChokePct))))))
             lTarget = CInt(moTradeThrottle.ctlChoke.MeterHeight * (nValue - dMinPLPercent) / (dMaxChokePct - dMinChokePct))
@@ -531,9 +531,10 @@ Public Class CTradeEqualizer
 
         If moTradeThrottle.ctlMargin Is Nothing Then Exit Function
         ' The used-margin percent is read back from the margin meter's Value1 bar, so
-        ' UpdateThrottleStatus must have sized that bar first. It is a share of the meter height,
-        ' which is margin relative to the max-margin label, not a share of equity.
+        ' UpdateThrottleStatus must have sized that bar first. Its share of the meter height is
+        ' scaled by the max-margin label to a share of equity.
         dUsedMarginPercent = CSng(moTradeThrottle.ctlMargin.Value1Height / moTradeThrottle.ctlMargin.MeterHeight) * 100
+        If moTradeThrottle.lblMaxMargin.Text.Length <> 0 Then dUsedMarginPercent = dUsedMarginPercent * CSng(moTradeThrottle.lblMaxMargin.Text) / 100
 
         htThrottleLong = New SortedList(Of Integer, tSymbol)
         htThrottleShort = New SortedList(Of Integer, tSymbol)
@@ -553,7 +554,7 @@ Public Class CTradeEqualizer
         sAccount = goBrokerManager.DefaultBroker.DefaultAccount.AccountName
         ' The all-BP search starts at 2% per trade and rises by 1% on each pass of the Do loop.
         If bUseAllBP Then dMinAllocationPercent = 2
-        ' Paired with goMouse.Done at the end and on the invalid-equity exit.
+        ' Paired with goMouse.Done at the end and on the invalid-equity and abort exits.
         If bUseAllBP Then goMouse.Busy()
 
         'Initialize throttle list.
@@ -633,10 +634,10 @@ Public Class CTradeEqualizer
                     nPriority = 0
                     nShortsAdded = 0
                     nLongsAdded = 0
+                    bUseLongStatsForShort = False
                     For nSymbol = 0 To nTradesInPack - 1
                         ' Once the pack's short quota is filled, this flag lets the remaining
-                        ' slots take longs without the priority test. It is not cleared, so it
-                        ' holds for the rest of the call.
+                        ' slots take longs without the priority test, until the pack ends.
                         If nShortsAdded >= nTradesInPack - nLongsInPack Then bUseLongStatsForShort = True
 
                         'Get next ranked symbol.
@@ -702,6 +703,7 @@ Public Class CTradeEqualizer
                             If Not oDP Is Nothing AndAlso oDP.NumRec > 0 Then
                                 moDataManager.GetLastBarInfo(oDP, True, nEndRec, dEndDate, dLastClose)
                                 If dLastClose > 0 Then
+                                    dFundsNeeded = 0
                                     nQuantity = CalculateThrottleQuantity(oOrder = IOrder.enuOrderAction.enuBuy, dLastClose, dEquity, dMinAllocationPercent, oDP, sProfile, nEndRec, dEndDate, False, dMargin, dFundsNeeded)
                                     ' SubmitThrottleTrade returns False once the allocation is
                                     ' used up. The Exit For ends only this pack.
@@ -719,7 +721,10 @@ Public Class CTradeEqualizer
 
                         ' An abort in the trade plan manager ends the call at once, and it returns
                         ' False.
-                        If goBrokerManager.TradePlanManager.PrivoTraAborted Then Exit Function
+                        If goBrokerManager.TradePlanManager.PrivoTraAborted Then
+                            If bUseAllBP Then goMouse.Done()
+                            Exit Function
+                        End If
                     Next
                 Next
 
