@@ -424,13 +424,13 @@ Public Class CTradeThrottle
 
                                 End If
 
-                                dTotalChokePcnt += dOptionChoke
+                                If .dLastPrice > 0.0R Then dTotalChokePcnt += dOptionChoke
 
                                 ' dActiveMinChoke tracks the widest position distance and
                                 ' dActiveMaxChoke the narrowest, both starting from the choke
                                 ' setting.
-                                dActiveMinChoke = Math.Max(dActiveMinChoke, dOptionChoke)
-                                dActiveMaxChoke = Math.Min(dActiveMaxChoke, dOptionChoke)
+                                If .dLastPrice > 0.0R Then dActiveMinChoke = Math.Max(dActiveMinChoke, dOptionChoke)
+                                If .dLastPrice > 0.0R Then dActiveMaxChoke = Math.Min(dActiveMaxChoke, dOptionChoke)
 
                             End If
 
@@ -516,6 +516,8 @@ Public Class CTradeThrottle
             ' meter. The division is skipped when the range is empty.
             nTop = CInt(moTradeThrottle.ctlChoke.MeterHeight * (1.0R - Math.Max(0.0R, Math.Min(1.0R, (dTotalChokePcnt - dMinChoke) / (dMaxChoke - dMinChoke)))))
 
+        Else
+            nTop = moTradeThrottle.ctlChoke.MeterHeight
         End If
 
         moTradeThrottle.ctlChoke.ExpectedValue = nTop
@@ -524,7 +526,7 @@ Public Class CTradeThrottle
         dActiveMinChoke = Math.Min(dActiveMinChoke, dMaxChoke)
         dActiveMaxChoke = Math.Max(dActiveMaxChoke, dMinChoke)
 
-        If nLong + nShort > 0 Then
+        If nLong + nShort > 0 AndAlso dMaxChoke <> dMinChoke Then
 
             ' Value1 rises from the choke level by the widest distance beyond it, and Value2 hangs
             ' below it by the narrowest. Example: range 1 to 5, meter 200, choke 3, distances 2 to
@@ -541,7 +543,7 @@ Public Class CTradeThrottle
         moTradeThrottle.ctlChoke.Value1Top = nTop
         moTradeThrottle.ctlChoke.Value1Height = nShortMeterHeight
 
-        If nLong + nShort > 0 Then
+        If nLong + nShort > 0 AndAlso dMaxChoke <> dMinChoke Then
 
             nTop = CInt(moTradeThrottle.ctlChoke.MeterHeight * (1.0F - Math.Max(0.0F, Math.Min(1.0F, (dChokeValue - dMinChoke) / (dMaxChoke - dMinChoke)))))
             nShortMeterHeight = CInt(moTradeThrottle.ctlChoke.MeterHeight * (dChokeValue - dActiveMaxChoke) / (dMaxChoke - dMinChoke))
@@ -705,9 +707,10 @@ Public Class CTradeThrottle
         If moTradeThrottle.ctlMargin Is Nothing Then Exit Function
 
         ' The used-margin percent is read back from the margin meter drawn by the last status
-        ' update, as a percent of the meter's height. It lags until UpdateThrottleStatus runs
-        ' again.
+        ' update, scaled by the max-margin percent to a percent of buying power. It lags until
+        ' UpdateThrottleStatus runs again.
         fUsedMarginPcnt = CSng(moTradeThrottle.ctlMargin.Value1Height / moTradeThrottle.ctlMargin.MeterHeight) * 100.0F
+        If moTradeThrottle.lblMaxMargin.Text.Length <> 0 Then fUsedMarginPcnt = fUsedMarginPcnt * CSng(moTradeThrottle.lblMaxMargin.Text) / 100.0F
 
         colLongs = New SortedList(Of Integer, tSymbol)
         colShorts = New SortedList(Of Integer, tSymbol)
@@ -794,6 +797,7 @@ Public Class CTradeThrottle
                     nPriorityLevel = 0
                     nShort = 0
                     nLong = 0
+                    bFullPack = False
 
                     For nSPtr = 0 To nTradesInPack - 1
 
@@ -884,6 +888,7 @@ Public Class CTradeThrottle
 
                                 If dLastClose > 0.0R Then
 
+                                    dFundsNeeded = 0.0R
                                     nQuantity = CalculateThrottleQuantity(eOrderAction = IOrder.enuOrderAction.enuBuy, dLastClose, dInitialBP, bUseBP, oDP, sProfile, nEndRec, dtEndDate, dMargin, dFundsNeeded)
 
                                     ' SubmitThrottleTrade returns False once the allocation cap is
@@ -921,7 +926,10 @@ Public Class CTradeThrottle
 
                         ' The abort flag is checked after every slot, so a cancel stops sizing
                         ' within one symbol.
-                        If goBrokerManager.TradePlanManager.PrivoTraAborted Then Return False
+                        If goBrokerManager.TradePlanManager.PrivoTraAborted Then
+                            If bUseAllBP Then goMouse.Done()
+                            Return False
+                        End If
 
                     Next nSPtr
 
