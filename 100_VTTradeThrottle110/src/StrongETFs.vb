@@ -189,11 +189,12 @@ Public Class CThrottle_StrongETFs
             bOK = goOTProcessCallback.ResolveSymbolEx(asETFs(nIndex), "", "", enuSymbolType.enuSymbolTypeStock, oResolvedSymbol, oCompleteSymbol)
             If bOK = True AndAlso GetVBAFloat(sVBAETFSelector, oCompleteSymbol, goGlobals.OT_Now(), False, nRunningValue, sErrorMsg) = True Then
                 ' Funds are keyed by score in a sorted list, which rejects duplicate keys. A
-                ' tied score is nudged up by 0.0001 until it is free, so both funds stay
+                ' tied score is nudged up by 0.0001, or by a millionth of the score when that
+                ' is larger, until it is free, so both funds stay
                 ' listed. With two funds scoring 1.5, the later one becomes 1.5001 and ranks
                 ' above the first.
                 While colSortedETFs.ContainsKey(nRunningValue) = True
-                    nRunningValue += 0.0001F
+                    nRunningValue += Math.Max(0.0001F, Math.Abs(nRunningValue) * 0.000001F)
                 End While
                 If colSortedETFs.ContainsKey(nRunningValue) = False Then
                     colSortedETFs.Add(nRunningValue, asETFs(nIndex))
