@@ -60,10 +60,10 @@ Public Class ctlThrottle
 				.FillRectangle(moValue2Brush, 0, mnValue2Top, 10, mnValue2Height)
 				.DrawRectangle(Pens.Black, 0, mnValue2Top, 10, mnValue2Height)
 
-				' The outline starts at y = MAINHEIGHT and is MAINHEIGHT - MeterHeight tall. At
-				' the default MeterHeight of 175 its height is zero and it draws as a horizontal
-				' line at y 175; a MeterHeight of 150 gives a box from y 175 to 200.
-				.DrawRectangle(Pens.Black, 0, MAINHEIGHT, 10, MAINHEIGHT - mnMeterHeight)
+				' The outline starts at y 0 and is MeterHeight tall, as the bars are placed. At the
+				' default MeterHeight of 175 it runs from y 0 to 175; a MeterHeight of 150 gives a
+				' box from y 0 to 150.
+				.DrawRectangle(Pens.Black, 0, 0, 10, mnMeterHeight)
 
 				If mbLineVisible = True Then
 
