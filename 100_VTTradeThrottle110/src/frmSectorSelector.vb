@@ -149,8 +149,8 @@ Partial Public Class frmSectorSelector
                             ' gives 2, "0.5" gives 0 and is rejected, and "0.6" gives 1 and is
                             ' accepted. A number beyond Integer range, such as "3000000000",
                             ' passes IsNumeric but makes CInt throw an OverflowException. That
-                            ' input leaves through the exception handling instead of producing a
-                            ' message.
+                            ' input leaves through the exception handling, which reports the
+                            ' exception's message.
                             If CInt(txtGroup1_MS_MaxETFs.Text.Trim) <= 0 Then
                                 sErrorMsg = "Sector 1: Please enter a Postive number for Max ETFS to Select."
                                 ValidateCustomData = False
@@ -220,6 +220,10 @@ Partial Public Class frmSectorSelector
 
                 If txtGroup2_MS_ETFSelector.Text.Trim.Length = 0 Then
                     sErrorMsg = "Sector 2: Please specify an Indicator."
+                    ValidateCustomData = False
+                    Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup2_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 2: Symbol Selection Indicator - " & sErrorMsg
                     ValidateCustomData = False
                     Exit Function
                 End If
@@ -295,6 +299,10 @@ Partial Public Class frmSectorSelector
                     sErrorMsg = "Sector 3: Please specify an Indicator."
                     ValidateCustomData = False
                     Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup3_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 3: Symbol Selection Indicator - " & sErrorMsg
+                    ValidateCustomData = False
+                    Exit Function
                 End If
 
                 If txtGroup3_MS_MaxETFs.Text.Trim.Length > 0 Then
@@ -362,6 +370,10 @@ Partial Public Class frmSectorSelector
 
                 If txtGroup4_MS_ETFSelector.Text.Trim.Length = 0 Then
                     sErrorMsg = "Sector 4: Please specify an Indicator."
+                    ValidateCustomData = False
+                    Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup4_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 4: Symbol Selection Indicator - " & sErrorMsg
                     ValidateCustomData = False
                     Exit Function
                 End If
@@ -433,6 +445,10 @@ Partial Public Class frmSectorSelector
                     sErrorMsg = "Sector 5: Please specify an Indicator."
                     ValidateCustomData = False
                     Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup5_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 5: Symbol Selection Indicator - " & sErrorMsg
+                    ValidateCustomData = False
+                    Exit Function
                 End If
 
                 If txtGroup5_MS_MaxETFs.Text.Trim.Length > 0 Then
@@ -500,6 +516,10 @@ Partial Public Class frmSectorSelector
 
                 If txtGroup6_MS_ETFSelector.Text.Trim.Length = 0 Then
                     sErrorMsg = "Sector 6: Please specify an Indicator."
+                    ValidateCustomData = False
+                    Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup6_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 6: Symbol Selection Indicator - " & sErrorMsg
                     ValidateCustomData = False
                     Exit Function
                 End If
@@ -571,6 +591,10 @@ Partial Public Class frmSectorSelector
                     sErrorMsg = "Sector 7: Please specify an Indicator."
                     ValidateCustomData = False
                     Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup7_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 7: Symbol Selection Indicator - " & sErrorMsg
+                    ValidateCustomData = False
+                    Exit Function
                 End If
 
                 If txtGroup7_MS_MaxETFs.Text.Trim.Length > 0 Then
@@ -638,6 +662,10 @@ Partial Public Class frmSectorSelector
 
                 If txtGroup8_MS_ETFSelector.Text.Trim.Length = 0 Then
                     sErrorMsg = "Sector 8: Please specify an Indicator."
+                    ValidateCustomData = False
+                    Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup8_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 8: Symbol Selection Indicator - " & sErrorMsg
                     ValidateCustomData = False
                     Exit Function
                 End If
@@ -709,6 +737,10 @@ Partial Public Class frmSectorSelector
                     sErrorMsg = "Sector 9: Please specify an Indicator."
                     ValidateCustomData = False
                     Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup9_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 9: Symbol Selection Indicator - " & sErrorMsg
+                    ValidateCustomData = False
+                    Exit Function
                 End If
 
                 If txtGroup9_MS_MaxETFs.Text.Trim.Length > 0 Then
@@ -778,6 +810,10 @@ Partial Public Class frmSectorSelector
                     sErrorMsg = "Sector 10: Please specify an Indicator."
                     ValidateCustomData = False
                     Exit Function
+                ElseIf Not CPrivoTraMethodBase.ParseIndicatorFormula(txtGroup10_MS_ETFSelector.Text, Nothing, Nothing, sErrorMsg) Then
+                    sErrorMsg = "Sector 10: Symbol Selection Indicator - " & sErrorMsg
+                    ValidateCustomData = False
+                    Exit Function
                 End If
 
                 If txtGroup10_MS_MaxETFs.Text.Trim.Length > 0 Then
@@ -817,8 +853,8 @@ Partial Public Class frmSectorSelector
                 & "NATIVE EXCEPTION INFO/STACK:" _
                 & ControlChars.NewLine _
                 & sNativeError, False)
-            ' sErrorMsg is not set on this path. The caller gets False with either an empty
-            ' message or whatever text was assigned before the exception.
+            ' sErrorMsg is set to the exception's message so the caller gets a reason with False.
+            sErrorMsg = "Please check the entered values: " & ex.Message
             Return False
         End Try
     End Function
