@@ -166,7 +166,7 @@ Partial Public Class frmThrottleEquitySettings
         stack = String.Empty
 		
 		Try
-			If Not IsNumeric(txtUpdateInterval.Text) OrElse CSng(txtUpdateInterval.Text) <= 0 Then
+			If Not IsNumeric(txtUpdateInterval.Text) OrElse CSng(txtUpdateInterval.Text) <= 0.5 Then
                 MsgBox(TL("The Update Interval (seconds) must be a positive number."), MsgBoxStyle.OkOnly, TL("Invalid settting"))
 				ValidateUI = False
 				Exit Function
@@ -174,7 +174,7 @@ Partial Public Class frmThrottleEquitySettings
 			
 			If chkMinShortPrice.Checked Then
 				' Zero passes here, unlike the interval, shares and increments checks, which need
-				' a value above zero.
+				' a value above one half.
 				If Not IsNumeric(txtMinShortPrice.Text) OrElse CSng(txtMinShortPrice.Text) < 0 Then
                     MsgBox(TL("Minimum Short Price must be a positive number."), MsgBoxStyle.OkOnly, TL("Invalid settting"))
 					ValidateUI = False
@@ -204,7 +204,7 @@ Partial Public Class frmThrottleEquitySettings
 			End If
 			
 			If chkMaxSharesPerTrade.Checked Then
-				If Not IsNumeric(txtMaxSharesPerTrade.Text) OrElse CSng(txtMaxSharesPerTrade.Text) <= 0 Then
+				If Not IsNumeric(txtMaxSharesPerTrade.Text) OrElse CSng(txtMaxSharesPerTrade.Text) <= 0.5 Then
                     MsgBox(TL("Maximum Shares per Trade must be a positive number."), MsgBoxStyle.OkOnly, TL("Invalid settting"))
 					ValidateUI = False
 					Exit Function
@@ -212,7 +212,7 @@ Partial Public Class frmThrottleEquitySettings
 			End If
 			
 			If chkTradeInIncrements.Checked Then
-				If Not IsNumeric(txtTradeInIncrements.Text) OrElse CSng(txtTradeInIncrements.Text) <= 0 Then
+				If Not IsNumeric(txtTradeInIncrements.Text) OrElse CSng(txtTradeInIncrements.Text) <= 0.5 Then
                     MsgBox(TL("Share Increments must be a positive number."), MsgBoxStyle.OkOnly, TL("Invalid settting"))
 					ValidateUI = False
 					Exit Function
