@@ -219,6 +219,7 @@ Partial Public Class frmTradeThrottle
             OrderSignalPriority()
 
             ' Start the trade throttle timer
+            If moTradeThrottleTimer IsNot Nothing Then moTradeThrottleTimer.Dispose()
             moTradeThrottleTimer = New System.Windows.Forms.Timer
             With moTradeThrottleTimer
                 ' The timer fires every 500 ms, and each successful load creates a new one.
@@ -360,6 +361,7 @@ Partial Public Class frmTradeThrottle
         ' ShowDialog is modal, so this call returns only after the order window is closed.
         fThrottleOrders.Initialize(moDataManager, colExitTrades, colEnterTrades, Not mbTradeEqualizer, moOTUtility)
         fThrottleOrders.ShowDialog()
+        fThrottleOrders.Dispose()
 
     End Sub
 
@@ -575,8 +577,9 @@ Partial Public Class frmTradeThrottle
 
         ' Get the minimum and maximum choke from the GUI
         nMinChoke = CSng(lblMinChoke.Text)
-        ' The scaling divides by (max - min), so the two chokes must differ.
+        ' The scaling divides by (max - min), so equal chokes leave the bar where it is.
         nMaxChoke = CSng(lblMaxChoke.Text)
+        If nMaxChoke = nMinChoke Then Exit Sub
 
         ' Using the choke user setting, compute the proper scroll bar value
         Me.trkChoke.Value = Max(Min(Me.trkChoke.Minimum + ((CSng(Me.cmdChoke.Text) - nMinChoke) / (nMaxChoke - nMinChoke) _
