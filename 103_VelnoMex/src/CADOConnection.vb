@@ -265,14 +265,20 @@ Public Class CADOConnection
                     BuildSQLServerTableColumn(asValues, nColStart, sColumn)
                 Else
 
-                    BuildJETColumnStmt(asValues, nColStart, sColumn, Nothing)
+                    Select Case asValues(nColStart + 1).Trim.ToUpper.Substring(0, 1)
+                        Case "S", "T"
+                            BuildJETColumnStmt(asValues, nColStart, sColumn, Nothing)
+                        Case Else
+                            ' Only S/T read the length slot, so it is left out for other types.
+                            BuildJETColumnStmt(New String() {asValues(nColStart), asValues(nColStart + 1), asValues(nColStart + 3)}, 0, sColumn, Nothing)
+                    End Select
 
                 End If
 
                 'add the column to the list
                 sColumnStmt &= " " & sColumn & ","
                 'build a primary key list
-                sPrimaryKey &= "[" & asValues(nColStart).Trim & "],"
+                If sPrimaryKey.Length > 0 Then sPrimaryKey &= "[" & asValues(nColStart).Trim & "],"
 
             Next
 
@@ -280,7 +286,11 @@ Public Class CADOConnection
             sColumnStmt = "( " & sColumnStmt
 
             'closeout the primary key list
-            sPrimaryKey = sPrimaryKey.Substring(0, sPrimaryKey.Length - 1) & " ))"
+            If sPrimaryKey.Length > 0 Then
+                sPrimaryKey = sPrimaryKey.Substring(0, sPrimaryKey.Length - 1) & " ))"
+            Else
+                sColumnStmt = sColumnStmt.Substring(0, sColumnStmt.Length - 1) & " )"
+            End If
 
         End If
 
@@ -322,9 +332,8 @@ Public Class CADOConnection
             Case "B"
                 sDefault &= " DEFAULT 0 "
             Case "D"
-                ' The date text follows the current culture's short date format, e.g. 1/1/1900
-                ' under en-US.
-                sDefault &= " DEFAULT " & CType(#1/1/1900#, String)
+                ' The date is written as a Jet #...# literal, read as month/day/year.
+                sDefault &= " DEFAULT #1/1/1900# "
             Case "F"
                 sDefault &= " DEFAULT 0 "
             Case "M"
@@ -494,7 +503,7 @@ Public Class CADOConnection
             Select Case sModifierType
 
                 Case "A"
-                    sColumnModifier = "AUTOINCREMENT"
+                    sColumnModifier = "IDENTITY"
                 Case "F"
                     sColumnModifier = "FOREIGN KEY"
                 Case "U"
@@ -588,7 +597,7 @@ Public Class CADOConnection
 
                                 Log("{0}: Alter table operation with no table present. operation aborted.", sTable)
 
-                                Throw New ApplicationException(String.Format(TL("Invalid operation {%1}", sOperator)))
+                                Throw New ApplicationException(TL("Invalid operation {%1}", sOperator))
                             End If
 
                             sRecordCount = String.Format("SELECT COUNT(*) FROM {0}", sTable)
@@ -682,7 +691,7 @@ Public Class CADOConnection
 
                         Case Else
 
-                            Throw New ApplicationException(String.Format(TL("Invalid operation {%1}", sOperator)))
+                            Throw New ApplicationException(TL("Invalid operation {%1}", sOperator))
 
                     End Select
 
@@ -990,7 +999,12 @@ Public Class CADOConnection
                 'open the connection.
                 oConnectionEx.Open()
                 'execute the reader. Note: the close connection option. (Don't close the command.)
-                Return oCommand.ExecuteReader(CommandBehavior.CloseConnection)
+                Try
+                    Return oCommand.ExecuteReader(CommandBehavior.CloseConnection)
+                Catch
+                    oConnectionEx.Close()
+                    Throw
+                End Try
 
             Catch ex1 As OleDbException
                 DumpException(ex1, sSQL)
