@@ -361,7 +361,7 @@ Public Class CAIResults
     Public Function Add(ByVal bSystem As Boolean, ByVal fValue As Single) As Integer
         Dim sTmp As String = String.Empty
         Try
-            Add(New CAIResult(bSystem, fValue))
+            Return Add(New CAIResult(bSystem, fValue))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTmp, False)
@@ -372,7 +372,7 @@ Public Class CAIResults
     Public Function Add(ByVal bSystem As Boolean, ByVal fValue As Single, ByVal bCondition As Boolean) As Integer
         Dim sTmp As String = String.Empty
         Try
-            Add(New CAIResult(bSystem, fValue, bCondition))
+            Return Add(New CAIResult(bSystem, fValue, bCondition))
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTmp, False)
