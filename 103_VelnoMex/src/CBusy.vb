@@ -304,7 +304,10 @@ NORMAL_EXIT:
                 Else
                     ' Pops the drag level. This assumes no other level was pushed on top of it
                     ' during the drag.
+                    Dim oDragIcon As Cursor = Nothing
+                    If mbDropSupported Then oDragIcon = maMouse(mnIndex).icMouseIcon
                     Me.done()
+                    If Not oDragIcon Is Nothing Then oDragIcon.Dispose()
                 End If
             End If
             mbDragging = bDragging
@@ -331,7 +334,10 @@ NORMAL_EXIT:
         Set(ByVal bDropSupported As Boolean)
 
             If mbDragging And (mbDropSupported <> bDropSupported) Then
+                Dim oDragIcon As Cursor = Nothing
+                If mbDropSupported Then oDragIcon = maMouse(mnIndex).icMouseIcon
                 Call done()
+                If Not oDragIcon Is Nothing Then oDragIcon.Dispose()
                 If bDropSupported Then
                     Dim oStream As New MemoryStream(My.Resources.FL_DragSymbolCursor)
                     Me.MouseIcon = New Cursor(oStream)
@@ -469,7 +475,7 @@ NORMAL_EXIT:
                 gfrmThreadSynch.BeginInvoke(New DelegateThreadSynchSubString(AddressOf ProcessMajorSet), New Object() {sProcessMajor})
             Else
                 If goGlobals.Mode = enuMode.GAME_MODE Then
-                    If msGameSymbol.Length > 0 Then
+                    If Not String.IsNullOrEmpty(msGameSymbol) Then
                         ' Replaces every case-sensitive occurrence of the symbol when it appears
                         ' as a separate word between spaces. With symbol "XYZ", "Loading XYZ data"
                         ' becomes "Loading Game Symbol data". A symbol at the very start or end of
