@@ -121,7 +121,7 @@ Partial Public Class CCommandLineArguments
 					' The pattern is read with IgnorePatternWhitespace, so the space before the
 					' group is ignored. The tabs, the (?#...) comments and the CRLFs only lay out
 					' the pattern, and a literal space would need escaping.
-					sPattern &= "[\-/]" & Regex.Escape(masArguments(i)) & "\s+ ([^""\r\n\s]+)(?<!" & sPatternTmp & ")\s+|" & vbTab & vbTab & "(?#Argument with data, not enclosed in quotes. Data cannot contain CRLF, quote, or white space)" & vbCrLf
+					sPattern &= "[\-/]" & Regex.Escape(masArguments(i)) & "\s+ ([^""\r\n\s]+)\s(?<!" & sPatternTmp & ")\s*|" & vbTab & vbTab & "(?#Argument with data, not enclosed in quotes. Data cannot contain CRLF, quote, or white space)" & vbCrLf
 
 				End If 
 
