@@ -40,11 +40,14 @@ Public Class COptionContractITMComparer
                     ' Calls are in the money below the stock. With stock 50, strike 45 gives 5 and
                     ' strike 55 gives -5.
                     fLeftStrikeRelativeToStock = mfStock - oLeft.Contract.StrikePrice
-                    fRightStrikeRelativeToStock = mfStock - oRight.Contract.StrikePrice
                 Else
                     ' Puts are in the money above the stock. With stock 50, strike 55 gives 5 and
                     ' strike 45 gives -5.
                     fLeftStrikeRelativeToStock = oLeft.Contract.StrikePrice - mfStock
+                End If
+                If (oRight.Contract.Call) Then
+                    fRightStrikeRelativeToStock = mfStock - oRight.Contract.StrikePrice
+                Else
                     fRightStrikeRelativeToStock = oRight.Contract.StrikePrice - mfStock
                 End If
 
