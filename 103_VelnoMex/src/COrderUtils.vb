@@ -603,9 +603,9 @@ Public Class COrderUtils
 				Case enuOrderType.enuReserveTTO
 					Return TL("RT")
 				Case enuOrderType.enuStopLimit
-					' StopLimit shares "LI" with Limit, so an abbreviation does not identify the
-					' order type on its own.
-					Return TL("LI")
+					' StopLimit has its own abbreviation, separate from the "LI" used for
+					' Limit.
+					Return TL("SL")
 				Case enuOrderType.enuStopMarket
 					Return TL("SM")
 				Case enuOrderType.enuStopTrail
