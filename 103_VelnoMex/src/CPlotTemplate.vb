@@ -175,6 +175,7 @@ Partial Public Class CPlotTemplate
         Try
             mnType = nType
             msProgID = ""
+            msProgName = Nothing
             moPlottable = Nothing
             ' Option Strict Off lets the integer -1 be stored in the enum field without a cast.
             mnPlotArea = -1
