@@ -138,9 +138,9 @@ Public Class CPlottableUtil
                 oIni.SaveData(sSection, "ParamSymbolType", CInt(oPlottable.SymbolType))
             End If
 
-            ' When HeatMap is off, no heat-map keys are written, not even HeatMap itself.
+            ' HeatMap itself is always written; when it is off, no other heat-map keys are written.
+            oIni.SaveData(sSection, "HeatMap", oPlottable.HeatMap)
             If oPlottable.HeatMap Then
-                oIni.SaveData(sSection, "HeatMap", True)
                 oIni.SaveData(sSection, "HeatmapIndex", oPlottable.HeatmapParameterIndex)
                 oIni.SaveData(sSection, "HeatmapMin", oPlottable.HeatmapParameterMinimum)
                 oIni.SaveData(sSection, "HeatmapMax", oPlottable.HeatmapParameterMaximum)
