@@ -104,8 +104,8 @@ Imports ZenveLor
         Static strFile As String
         Dim strName As String
 
-        'Try the last path
-        If Len(strFile) > 0 Then
+        'Try the last path, unless the Database file defines the service
+        If Len(strFile) > 0 AndAlso (strFile = AppPath() & "\Database\" & COMPONENT_INI_FILE OrElse Len(CIni.LoadStringFromIni(AppPath() & "\Database\" & COMPONENT_INI_FILE, sServiceID, "Name", "")) = 0) Then
             strName = CIni.LoadStringFromIni(strFile, sServiceID, "Name", "")
 
             If Len(strName) > 0 Then
@@ -114,7 +114,8 @@ Imports ZenveLor
             End If
         End If
 
-        ' Search order is the cached file, then Database, then each plugin folder in Dir order.
+        ' Search order is the cached file (used only when it is Database or Database lacks the ID),
+        ' then Database, then each plugin folder in Dir order.
         ' The first file whose section has a non-empty Name wins, so an ID defined in both
         ' Database and a plugin resolves to Database. A service without a Name key is never found.
         strFile = AppPath() & "\Database\" & COMPONENT_INI_FILE
