@@ -78,6 +78,7 @@ Public Class CPrintText
 
             Dim oPrintWnd As PrintDialog = New PrintDialog()
             Dim oPrintDoc As New PrintDocument
+            Try
 
             ' Set printer document title
             msTitleLeft = sTitleLeft.Trim
@@ -97,6 +98,7 @@ Public Class CPrintText
 
                 ' Split text into lines
                 masLines = Split(sText, vbNewLine)
+                If masLines.Length > 1 AndAlso masLines(masLines.Length - 1).Length = 0 Then ReDim Preserve masLines(masLines.Length - 2)
 
                 ' Set page number
                 mnPageNumber = 1
@@ -119,8 +121,10 @@ Public Class CPrintText
 
             End If
 
-            oPrintWnd.Dispose()
-            oPrintDoc.Dispose()
+            Finally
+                oPrintWnd.Dispose()
+                oPrintDoc.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sCallStack, False)
@@ -223,17 +227,19 @@ Public Class CPrintText
 
             ' Get font height
             fHeight = oGR.MeasureString("Dummy_pPqQW", oFont).Height
+            Dim fTop As Single = fY
 
             ' Print body lines until page is full
-            While mnLine < masLines.Length - 1 AndAlso fY + fHeight < e.MarginBounds.Bottom - fHeight * 2
+            While mnLine < masLines.Length AndAlso fY + fHeight < e.MarginBounds.Bottom - fHeight * 2
 
                 ' Get line height
                 fTempHeight = oGR.MeasureString(masLines(mnLine), oFont, oLayoutSize).Height
 
                 ' Print if enough space
-                If fY + fTempHeight <= e.MarginBounds.Bottom - fHeight * 2 Then
+                If fY + fTempHeight <= e.MarginBounds.Bottom - fHeight * 2 OrElse fY = fTop Then
 
-                    ' A line that does not fit is not drawn and mnLine stays put, but fY still
+                    ' A line that does not fit is not drawn and mnLine stays put, unless it starts
+                    ' the page, where it is drawn clipped to the body area. fY still
                     ' advances. That ends the loop and carries the line to the next page. The
                     ' rectangle stops at the footer band.
                     oLayoutRectangle.X = fX
@@ -261,7 +267,7 @@ Public Class CPrintText
 
             ' HasMorePages makes PrintDocument raise PrintPage again. mnLine carries over, so the
             ' next page resumes at the first undrawn line.
-            e.HasMorePages = (mnLine < masLines.Length - 1)
+            e.HasMorePages = (mnLine < masLines.Length)
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sCallStack, True)
