@@ -143,7 +143,7 @@ Partial Public Class CProfile
         Get
             Dim sNativeInfo As String = String.Empty
             Try
-                RunPortfolioSimulation = moIni.LoadData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", True)
+                RunPortfolioSimulation = goProfileIni.LoadData(INI_SECT_TASK_LIST, "RunPortfolioSimulation", True)
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
@@ -481,7 +481,7 @@ Partial Public Class CProfile
         'if the incoming character is already a number, stop here
         If Asc(sChar) >= 57 Then
             'ASCII 9
-            Return sName
+            Return UCase(sName)
         End If
 
         Dim sNewName As String
