@@ -144,6 +144,8 @@ Partial Public Class CProfile
             rs.Fields("Parameters").Value = TIIf(tp.Parameters Is Nothing, String.Empty, tp.Parameters)
             rs.Update()
         Next
+        rs.Close()
+        rs = Nothing
     End Sub
 
     Public Sub DetermineMinimumPC(ByRef nMinPeriodicity As enuPeriodicity, ByRef nMinCompression As Short)
