@@ -468,6 +468,7 @@ Partial Public Class CProfile
                 Next nPeriodsCnt
               End If
             Next nCnt
+            ValidateNumberOfBarsLoadedVT = bAdjusted
             If bAdjusted Then
                 If sList.Length > 0 Then
                     sList = Left(sList, sList.Length - 2)
