@@ -107,9 +107,9 @@ Partial Public Class CProfile
                 If rs.EOF = True Then
                     rs.AddNew()
 
-                    rs.Fields("Symbol").Value = SQLFixup(oDP.Symbol)
-                    rs.Fields("Country").Value = SQLFixup(oDP.Country)
-                    rs.Fields("Exchange").Value = SQLFixup(oDP.Exchange)
+                    rs.Fields("Symbol").Value = oDP.Symbol
+                    rs.Fields("Country").Value = oDP.Country
+                    rs.Fields("Exchange").Value = oDP.Exchange
                     rs.Fields("SymbolType").Value = oDP.SymbolType
                     rs.Fields("Periodicity").Value = oDP.Periodicity
                     rs.Fields("Compression").Value = oDP.Compression
@@ -296,8 +296,10 @@ Partial Public Class CProfile
             rs = goGlobals.gdbProfile.OpenRecordset(sSQL)
             ' When every row already uses this source, the user is never prompted.
             If rs.BOF And rs.EOF Then
+                rs.Close()
                 Exit Sub
             End If
+            rs.Close()
 
             nResult = MsgBox(TL("We've detected symbols that are set to a different data source than the one you're setting now." & vbCrLf & "Do you want to set these symbols to the current data source?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Mixed Data Sources")
             If nResult <> MsgBoxResult.Yes Then
