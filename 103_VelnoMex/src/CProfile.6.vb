@@ -111,6 +111,8 @@ Partial Public Class CProfile
 				End If
 
 			End If
+			If oRS IsNot Nothing Then oRS.Close()
+			If oRSGlobal IsNot Nothing Then oRSGlobal.Close()
 			' True only when no exception was raised. When the filter accepts an exception, it is
 			' logged and the function returns the default False.
 			bRetVal = True
@@ -210,7 +212,7 @@ Partial Public Class CProfile
 		ReDim masIndicatorColumns(-1)
 		ReDim masIndicatorColumnsSettings(-1)
 
-		Dim sSQL As String = "SELECT * From [Columns] WHERE [Class]=0"
+		Dim sSQL As String = "SELECT * From [Columns] WHERE [Class]='I'"
 		Dim oRS As Recordset = goGlobals.gdbProfile.OpenRecordset(sSQL)
 
 		Do Until oRS.EOF
@@ -228,6 +230,7 @@ Partial Public Class CProfile
 			nColumns += 1
 			oRS.MoveNext()
 		Loop
+		oRS.Close()
 
 		If masIndicatorColumns.Length <> nColumns Then
 			ReDim Preserve masIndicatorColumns(nColumns - 1)
@@ -284,6 +287,7 @@ Partial Public Class CProfile
 				nColumns += 1
 				oPRS.MoveNext()
 			Loop
+			oPRS.Close()
 
 			If asFields.Length <> nColumns Then
 				ReDim Preserve asFields(nColumns - 1)
@@ -311,10 +315,11 @@ Partial Public Class CProfile
 
 		Dim sErr As String = String.Empty
 
+		Dim oRS As Recordset = Nothing
+
 		Try
 			Dim n As Integer = 0
 			Dim nNumRows As Integer
-			Dim oRS As Recordset
 			Dim sSQL As String = "SELECT * From [Columns] WHERE [" & msSymbolType & "FL] IS NOT NULL OR [" & msSymbolType & _
 					"FLEasy] IS NOT NULL"
 
@@ -326,7 +331,7 @@ Partial Public Class CProfile
 
 			' DAO RecordCount counts only rows already visited, so the cursor moves to the end
 			' before reading the count.
-			oRS.MoveLast(0)
+			If Not oRS.EOF Then oRS.MoveLast(0)
 			nNumRows = oRS.RecordCount
 
 			If nNumRows > 0 Then
@@ -335,9 +340,11 @@ Partial Public Class CProfile
 				Else
 					aoNames.Capacity = nNumRows
 				End If
+			ElseIf aoNames Is Nothing Then
+				aoNames = New SortedList()
 			End If
 
-			oRS.MoveFirst()
+			If nNumRows > 0 Then oRS.MoveFirst()
 
 			Do Until oRS.EOF()
 				' Keys are 0 to n-1 in recordset order. A list passed in that already holds these
@@ -352,6 +359,8 @@ Partial Public Class CProfile
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErr, False)
+		Finally
+			If oRS IsNot Nothing Then oRS.Close()
 		End Try
 	End Function
 
