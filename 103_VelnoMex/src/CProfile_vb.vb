@@ -61,6 +61,8 @@ Partial Public Class CProfile
             With dbConfig
               rs = .OpenRecordset("SELECT * FROM columns WHERE (" + SymbolType + "FL > 0 OR " + SymbolType + "FLEasy > 0) and Class = 'S' ", dao.RecordsetTypeEnum.dbOpenDynaset)
               sTempSQL = sTempSQL & GetMasterSignalCount_SQL(nPeriodicity, nCompression, sPrefixTable, rs, bQueryParameter) & ", "
+              rs.Close()
+              .Close()
             End With
           End If
         End If
@@ -89,7 +91,7 @@ Partial Public Class CProfile
     Dim nIndex As Integer
 
     tdfFocusList = goGlobals.gdbProfile.TableDefs("focuslist")
-    rsSignals.MoveFirst()
+    If rsSignals.RecordCount > 0 Then rsSignals.MoveFirst()
     For nIndex = 0 To goVote.NumPeriods - 1
       oPeriod = goVote(nIndex)
       sCheckField = "SignalPercentage"
