@@ -541,7 +541,7 @@ Public Class CProfitData
       sExginSecID = sCurrency & "USD"
     End If
 
-    ' The flag is taken from the first direction tried.
+    ' The flag follows the direction tried, and is updated below if the inverse is used.
     bDPUSDBase = sExginSecID.StartsWith("USD")
 
     'Get base securityBaseToUSD never get or create, client server mode only
@@ -593,6 +593,7 @@ Public Class CProfitData
       Else
         sExginSecID = "USD" & sCurrency
       End If
+      bDPUSDBase = sExginSecID.StartsWith("USD")
 
       'Get base securityToUSD never get or create, client server mode only
       oExginData = goIDataServer.GetDataReference(sExginSecID, oDP.Country, oDP.Exchange, oDP.SymbolType, Nothing, Nothing)
