@@ -125,6 +125,8 @@ Public Class CSWLiveAppComm
             Log(String.Format("Could not get '{0}' channel's port!", SW_PRODUCT_NAME))
         End Try
 
+        If moRootKey IsNot Nothing Then moRootKey.Close()
+
         Return sPort
     End Function
 
