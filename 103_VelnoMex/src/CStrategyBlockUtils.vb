@@ -248,9 +248,12 @@ Public Class CStrategyBlockUtils
             ' end fails the call and leaves the outputs untouched.
             If nNewStartRec < 0 Then nNewStartRec = 0
 
-            If nNumRec = 0 Then Return True
+            If nNumRec = 0 Then
+                nStartRec = nNewStartRec
+                Return True
+            End If
 
-            nEndRec = ConvertRecord(oDPFrom, oDPTo, nStartRec + nNumRec - 1, False, False)
+            nEndRec = ConvertRecord(oDPFrom, oDPTo, nStartRec + nNumRec - 1, False, True)
             If nEndRec < 0 Then Return False
 
             nStartRec = nNewStartRec
