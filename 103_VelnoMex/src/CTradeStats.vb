@@ -399,7 +399,7 @@ Public Class CTradeStats
                     dLongContractMargin = oPosition.EntryPrice + Math.Max(dRegMargin1, Math.Max(dRegMargin2, dRegMargin3))
                 End If
             Case Else
-                dLongContractMargin = Math.Abs(oPosition.Quantity) * oPosition.EntryPrice
+                dLongContractMargin = oPosition.EntryPrice
         End Select
         dMargin = Math.Abs(oPosition.Quantity) * dLongContractMargin
         Return True
@@ -601,9 +601,9 @@ Public Class CTradeStats
             Return False
         End If
 
-        ' Quantities are compared with their signs, not by absolute value.
-        If oPos.Quantity <> oPut.Quantity OrElse _
-            oPos.Quantity <> oCall.Quantity Then
+        ' Quantities are compared by absolute value, since the legs differ in sign.
+        If Math.Abs(oPos.Quantity) <> Math.Abs(oPut.Quantity) OrElse _
+            Math.Abs(oPos.Quantity) <> Math.Abs(oCall.Quantity) Then
             Return False
         End If
 
@@ -641,7 +641,7 @@ Public Class CTradeStats
     End Function
 
     ''' <summary>
-    ''' Handles four option legs with one expiration, one underlying and one signed quantity.
+    ''' Handles four option legs with one expiration, one underlying and one absolute quantity.
     ''' </summary>
     Private Shared Function MarginEx4(ByVal colPositions As List(Of CPositionInfo), _
                                       ByVal fStockLeverage As Single, _
@@ -666,9 +666,9 @@ Public Class CTradeStats
             Return False
         End If
 
-        If colPositions(0).Quantity <> colPositions(1).Quantity OrElse _
-            colPositions(0).Quantity <> colPositions(2).Quantity OrElse _
-            colPositions(0).Quantity <> colPositions(3).Quantity Then
+        If Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(1).Quantity) OrElse _
+            Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(2).Quantity) OrElse _
+            Math.Abs(colPositions(0).Quantity) <> Math.Abs(colPositions(3).Quantity) Then
             Return False
         End If
 
@@ -820,7 +820,7 @@ Public Class CTradeStats
                 oPositionInfo = colPositionsSrc(i).Clone
                 oPositionInfo.Quantity = TIIf(fRemainingQuantity > fMinQuantity * 0.95, _
                                              TIIf(fOriginalQuantity > 0, fMinQuantity, -fMinQuantity), _
-                                             fOriginalQuantity)
+                                             TIIf(fOriginalQuantity > 0, fRemainingQuantity, -fRemainingQuantity))
                 oCol.Add(oPositionInfo)
                 fRemainingQuantity -= fMinQuantity
             Loop
@@ -930,7 +930,7 @@ Public Class CTradeStats
             Dim oDPDaily As CNSDPBase
             oDPDaily = oDP.GetDP(0, enuPeriodicity.enuPeriodDaily, 1)              'Take last confirmed daily bar
             nRecDaily = oDPDaily.FindRecordByDate(oDateCurrent)
-            If nRec < 0 Then
+            If nRec < 0 OrElse nRecDaily < 0 Then
                 Return 0
             End If
 
@@ -1292,9 +1292,9 @@ Public Class CTradeStats
         ElseIf nDepth > 25 Then
             Return False
         Else
-            If fTargetValue > fValue1 <> fTargetValue > fValueMid Then
+            If (fTargetValue > fValue1) <> (fTargetValue > fValueMid) Then
                 Return BinSearch(colPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fErrorAtEntry, fBidAskSpread, nDPRec, dTickSize, dDate, fPrice1, fValue1, fPriceMid, fValueMid, nDepth + 1, bHistorical, dCurrentDate, dMultiplierDate, fPriceUnderlier, fPrice)
-            ElseIf fTargetValue > fValueMid <> fTargetValue > fValue2 Then
+            ElseIf (fTargetValue > fValueMid) <> (fTargetValue > fValue2) Then
                 Return BinSearch(colPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fErrorAtEntry, fBidAskSpread, nDPRec, dTickSize, dDate, fPriceMid, fValueMid, fPrice2, fValue2, nDepth + 1, bHistorical, dCurrentDate, dMultiplierDate, fPriceUnderlier, fPrice)
             ElseIf fTargetValue = 0 AndAlso fValue1 < fValue2 Then
                 Return BinSearch(colPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fErrorAtEntry, fBidAskSpread, nDPRec, dTickSize, dDate, fPrice1, fValue1, fPriceMid, fValueMid, nDepth + 1, bHistorical, dCurrentDate, dMultiplierDate, fPriceUnderlier, fPrice)
