@@ -172,6 +172,9 @@ Partial Public Class CUtility
                 End If
             Catch ex As Exception
                 GetAssociatedProgram = ""
+            Finally
+                If oKey IsNot Nothing AndAlso oKey IsNot Microsoft.Win32.Registry.ClassesRoot Then oKey.Close()
+                If oSubKey IsNot Nothing AndAlso oSubKey IsNot Microsoft.Win32.Registry.ClassesRoot Then oSubKey.Close()
             End Try
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
@@ -275,8 +278,10 @@ Partial Public Class CUtility
             oData.moFunction = oFunction
             oData.mnID = nID
             ' This is a one-shot timer, since the period is Infinite, and nDelay is in
-            ' milliseconds. Keeping the timer in a field keeps it reachable until it fires.
-            moTimer = New System.Threading.Timer(AddressOf NotifyTimer, oData, nDelay, Timeout.Infinite)
+            ' milliseconds. Keeping the timer in moTimers keeps it reachable until it fires.
+            SyncLock moTimers
+                moTimers(oData) = New System.Threading.Timer(AddressOf NotifyTimer, oData, nDelay, Timeout.Infinite)
+            End SyncLock
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackInfo, False)
         End Try
@@ -295,8 +300,10 @@ Partial Public Class CUtility
         oData.moFunction.MyCallback(oData.mnID)
 
         ' The timer is released only after the callback returns.
-        moTimer.Dispose()
-        moTimer = Nothing
+        SyncLock moTimers
+            moTimers(oData).Dispose()
+            moTimers.Remove(oData)
+        End SyncLock
     
     End Sub
 
@@ -308,7 +315,7 @@ Partial Public Class CUtility
         sNativeStackInfo = String.Empty
     
         Try
-            Dim oResultsDB As dao.Database
+            Dim oResultsDB As dao.Database = Nothing
             Dim oResultsDir As IO.DirectoryInfo = New IO.DirectoryInfo(AppPath & "\Results\")
             Dim oResultsDBFile As IO.FileInfo = New IO.FileInfo(AppPath & "\Results\" & sProfileName & ".otr")
 
@@ -318,17 +325,22 @@ Partial Public Class CUtility
 
             If Not oResultsDir.Exists Then oResultsDir.Create()
             'But we need to create the database 
-            If Not oResultsDBFile.Exists Then
-                oResultsDB = goDBEngine.CreateDatabase(oResultsDBFile.FullName, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-                ' True marks a newly created file for the version check. False is used for an
-                ' existing one.
-                CheckResultsVersion(oResultsDB, oResultsDBFile, True)
-            Else
-                oResultsDB = goDBEngine.OpenDatabase(oResultsDBFile.FullName, False, False)
-                CheckResultsVersion(oResultsDB, oResultsDBFile, False)
-            End If
+            Try
+                If Not oResultsDBFile.Exists Then
+                    oResultsDB = goDBEngine.CreateDatabase(oResultsDBFile.FullName, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+                    ' True marks a newly created file for the version check. False is used for an
+                    ' existing one.
+                    CheckResultsVersion(oResultsDB, oResultsDBFile, True)
+                Else
+                    oResultsDB = goDBEngine.OpenDatabase(oResultsDBFile.FullName, False, False)
+                    CheckResultsVersion(oResultsDB, oResultsDBFile, False)
+                End If
 
-            Call InitializeResultsInternal(sProfileName, oResultsDB)
+                Call InitializeResultsInternal(sProfileName, oResultsDB)
+            Catch
+                If oResultsDB IsNot Nothing Then oResultsDB.Close()
+                Throw
+            End Try
 
             ' The database is activated only after all its tables and query definitions exist.
             Call SetDBResults(oResultsDB)
@@ -568,6 +580,7 @@ Partial Public Class CUtility
                 nPrevSortOrder = CInt(rs.Fields("SortOrder").Value)
                 rs.MoveNext()
             ElseIf StrComp(sTName, sTableName, vbTextCompare) = 0 Then
+                rs.Close()
                 Return
             Else
                 nSortOrder = CInt(rs.Fields("SortOrder").Value)
