@@ -282,7 +282,7 @@ Partial Public Class CUtility
         sSQLInsertCondition = "Parameters [parCondition] Text; " & _
                                 "Insert Into [" & SQLFixup(CONDITION_INFO_TABLE) & "] ([Condition]) Values([parCondition]);"
 
-        sSQLDeleteCondition = "Parameters [Condition] Text; " & _
+        sSQLDeleteCondition = "Parameters [parCondition] Text; " & _
                               "Delete From [" & SQLFixup(CONDITION_INFO_TABLE) & "] " & _
                               "Where [Condition] = [parCondition];"
 
@@ -315,7 +315,7 @@ Partial Public Class CUtility
         Dim sSQLDeleteStats As String
         Dim sSQLInsertStats As String
 
-        sSQLInsertStats = "Parameters [parSymbolIndex] Int, [parPatternName] Text, [parLastBarDate] Text, [parLastAnalyzed] Date; " & _
+        sSQLInsertStats = "Parameters [parSymbolIndex] Int, [parPatternName] Text, [parLastBarDate] Date, [parLastAnalyzed] Date; " & _
                           "Insert Into [" & SQLFixup(PATTERN_ANALYSIS_TABLE) & "] ([SymbolIndex], [PatternName], [LastBarDate], [LastAnalyzed]) " & _
                           "Values([parSymbolIndex], [parPatternName], [parLastBarDate], [parLastAnalyzed]);"
 
