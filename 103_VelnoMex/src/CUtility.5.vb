@@ -531,6 +531,7 @@ Done:
       ' An empty FocusList returns here and leaves moGroups and the removed list from the previous
       ' call unchanged.
       If oRS.EOF Then
+        oRS.Close()
         Exit Sub
       End If
       ' A DAO snapshot's RecordCount is only complete after moving to the last record.
