@@ -39,7 +39,7 @@ Partial Public Class CUtility
     Private Const CUR_VT_SYM32_VERSION As String = "VT11PR3F_2"
 
     '' Misc objects
-    Private moTimer As Threading.Timer
+    Private ReadOnly moTimers As New Dictionary(Of CCallbackData, Threading.Timer) ' DelayCall's timers that have not fired, by their data
 
     '' VelmeVik Lists
     Private masVTListTables() As String
@@ -527,6 +527,7 @@ Partial Public Class CUtility
                                 If nRet = 0 Then
                                     ' A failure here stops the whole scan, and the catch below
                                     ' resets the count to 0.
+                                    CloseHandle(hProcess)
                                     Throw New ApplicationException("GetModuleFileNameEx failed.")
                                 End If
                                 nStep = 13
