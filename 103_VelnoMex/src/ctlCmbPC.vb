@@ -88,6 +88,7 @@ Public Class ctlCmbPC
                     ' which then sets Editable to True.
                     DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown
             End Select
+            MyBase.OnDropDownStyleChanged(e)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
@@ -98,6 +99,7 @@ Public Class ctlCmbPC
         Dim oPeriod As CPeriod
 
         Try
+            MyBase.OnKeyPress(e)
             ' A read-only list swallows every typed character, not just Enter.
             If mbEditable = False Then
                 e.Handled = True
@@ -623,7 +625,9 @@ Public Class ctlCmbPC
             nKeyCode = e.KeyCode
             If mbEditable = False AndAlso (nKeyCode = Keys.Delete Or nKeyCode = Keys.Back) Then
                 nKeyCode = 0
+                e.Handled = True
             End If
+            MyBase.OnKeyDown(e)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, True)
         End Try
