@@ -42,6 +42,7 @@ Public Partial Class ctlCommissions
     , txtFunds.KeyPress _
     , txtFutures.KeyPress _
     , txtOptionsPerTrade.KeyPress _
+    , txtOptionsPerContract.KeyPress _
     , txtStockSlippage.KeyPress _
     , txtFundSlippage.KeyPress _
     , txtOptionSlippage.KeyPress _
