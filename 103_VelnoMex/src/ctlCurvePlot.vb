@@ -140,7 +140,15 @@ Partial Public Class ctlCurvePlot
         DetermineScale()
 
         ' With no samples the method returns before clearing, so nothing is drawn.
-        If mnMaxX = 0 Then Exit Sub
+        If mnMaxX = 0 Then
+            oPenY2Long.Dispose()
+            oPenY2Short.Dispose()
+            oPenBlack.Dispose()
+            oBrush.Dispose()
+            oFont.Dispose()
+            oSF.Dispose()
+            Exit Sub
+        End If
 
         ' A zero maximum would make the Y factor in DrawCurve divide by zero.
         If mfMaxY1 = 0.0# Then mfMaxY1 = 100.0!
@@ -293,7 +301,7 @@ Partial Public Class ctlCurvePlot
             mnMaxX = mnXStep + (CInt(Fix(mnMaxX / mnXStep)) * mnXStep)
         End If
 
-        If mbScatter AndAlso mafX.Length > 0 Then
+        If mbScatter AndAlso Not mafX Is Nothing AndAlso mafX.Length > 0 Then
             mfXMax = CSng(Math.Ceiling(mafX(UBound(mafX)) * 1000 / mnXStep) * mnXStep / 1000)
             mfXMin = CSng(Math.Floor(mafX(0) * 1000 / mnXStep) * mnXStep / 1000)
         End If
@@ -420,8 +428,8 @@ Partial Public Class ctlCurvePlot
             ' In scatter mode the inner vertical lines sit at real sample times: with 50 times and
             ' six lines, the first uses index CInt(0.2*50)-1 = 9. The last line stays at the right
             ' edge.
-            If mbScatter And Not i = nX - 1 And Not mfXMax = mfXMin Then
-                x = CInt(((mafX(CInt(i / (nX - 1) * mafX.Length) - 1) - mfXMin) / (mfXMax - mfXMin)) * dX)
+            If mbScatter And Not i = nX - 1 And Not mfXMax = mfXMin AndAlso Not mafX Is Nothing Then
+                x = CInt(((mafX(Math.Max(0, CInt(i / (nX - 1) * mafX.Length) - 1)) - mfXMin) / (mfXMax - mfXMin)) * dX)
             Else
                 x = CInt(CDbl(i * dX) / CDbl(nX - 1))
             End If
