@@ -97,6 +97,7 @@ Public Class ctlHistogramPlot
             mbInitializing = True
 
             mbTwoYAxes = False
+            mbRange = False
             msYAxisCaption = sYCaption
             msXAxisCaption = sXCaption
             mbShowlong = bLong
@@ -253,6 +254,7 @@ Public Class ctlHistogramPlot
         Dim fScale, fScale2 As Single
         Dim sDash As String = "-----       "
 
+        Try
         nBottom = Me.Height - mnYBottom
         nRight = Me.Width - mnXRight
         ' The background is cleared before the Clear check, so Clear = True gives a blank white
@@ -292,9 +294,11 @@ Public Class ctlHistogramPlot
                 oGraphics.DrawString(msYAxisCaption2, oFont, oTextBrush, nRight + 35, 100 - sz.Width / 2, oFormat)
                 ' The dashes beside each axis caption act as a legend. The right one is black like
                 ' the second series, and the left one is green or red like the first.
+                oFont.Dispose()
                 oFont = New System.Drawing.Font("Arial", 12)
                 sz = oGraphics.MeasureString(sDash & msYAxisCaption, oFont)
                 oGraphics.DrawString(sDash, oFont, oTextBrush, nRight + 34, 100 - sz.Width / 2, oFormat)
+                oTextBrush.Dispose()
                 oTextBrush = New System.Drawing.SolidBrush(IIf(mbShowlong, System.Drawing.Color.Green, System.Drawing.Color.Red))
                 sz = oGraphics.MeasureString(sDash & msYAxisCaption, oFont)
                 oGraphics.DrawString(sDash, oFont, oTextBrush, 3, 100 - sz.Width / 2, oFormat)
@@ -316,10 +320,12 @@ Public Class ctlHistogramPlot
                 End If
             End If
         End If
+        Finally
         oLinePen.Dispose()
         oTextBrush.Dispose()
         oFont.Dispose()
         oFormat.Dispose()
+        End Try
 
     End Sub
 
@@ -342,9 +348,10 @@ Public Class ctlHistogramPlot
         Dim oPen As System.Drawing.Pen
 
         If afData Is Nothing Then Return
-        If afData.Length < mnNumX Then mnNumX = afData.Length
+        Dim nCount As Integer = mnNumX
+        If afData.Length - 1 < nCount Then nCount = afData.Length - 1
 
-        If mnNumX < 1 Then Exit Sub
+        If nCount < 1 Then Exit Sub
         If bSecondAxis Then
             fMin = mfMinScale2
             fMax = mfMaxScale2
@@ -364,8 +371,8 @@ Public Class ctlHistogramPlot
         ' outlines without fill, so they show as markers over the first series.
         fMaxRep = fWidth / 3
         If bSecondAxis Then fMaxRep = 1
-        Dim aoRectangle(0 To mnNumX - 1) As System.Drawing.RectangleF
-        For nX = 1 To mnNumX
+        Dim aoRectangle(0 To nCount - 1) As System.Drawing.RectangleF
+        For nX = 1 To nCount
             With aoRectangle(nX - 1)
                 ' Example: width 756 and 10 bars give a 65.6 pixel slot and a 21.9 pixel bar, so
                 ' bar 1 starts at CInt(32.8 + 50 - 10.9) = 72.
@@ -413,7 +420,7 @@ Public Class ctlHistogramPlot
         Dim fVal As Single
 
         If afData Is Nothing Then Return
-        If afData.Length < nNumSamples Then nNumSamples = afData.Length
+        If afData.Length - 1 < nNumSamples Then nNumSamples = afData.Length - 1
 
         ' A curve needs at least two points.
         If nNumSamples <= 1 Then Exit Sub
@@ -422,8 +429,8 @@ Public Class ctlHistogramPlot
         fMax = mfMaxScale2
         fWidth = (Me.Width - mnXLeft - mnXRight) / (mnNumX - 0)
         fScale = (Me.Height - mnYBottom - mnYTop) / (fMax - fMin)
-        Dim aoPoint(0 To mnNumX - 1) As System.Drawing.Point
-        For nSample = 1 To mnNumX
+        Dim aoPoint(0 To nNumSamples - 1) As System.Drawing.Point
+        For nSample = 1 To nNumSamples
             fVal = afData(nSample)
             aoPoint(nSample - 1).X = (nSample - 0.5) * fWidth + mnXLeft
             aoPoint(nSample - 1).Y = Me.Height - mnYBottom - (fVal - fMin) * fScale
@@ -455,8 +462,8 @@ Public Class ctlHistogramPlot
         If afDataMin Is Nothing Then Return
         If afDataMax Is Nothing Then Return
 
-        If afDataMin.Length < mnNumX Then mnNumX = afDataMin.Length
-        If afDataMax.Length < mnNumX Then mnNumX = afDataMax.Length
+        If afDataMin.Length - 1 < mnNumX Then mnNumX = afDataMin.Length - 1
+        If afDataMax.Length - 1 < mnNumX Then mnNumX = afDataMax.Length - 1
 
         If mnNumX < 1 Then Exit Sub
 
