@@ -615,9 +615,9 @@ Friend Class ctlThrottleOrders
                             ' nearest with ties to even. So 460 in increments of 100 becomes 500,
                             ' and 450 becomes 400.
                             nQuantityTemp = CType((nQuantity / nIncrements), Integer) * nIncrements
-                            ' With odd lots allowed, a rounded 0 is kept. Otherwise a rounded 0
+                            ' With odd lots disallowed, a rounded 0 is kept. Otherwise a rounded 0
                             ' falls back to the unrounded quantity.
-                            If bAllowOddLots Then
+                            If Not bAllowOddLots Then
                                 nQuantity = nQuantityTemp
                             ElseIf nQuantityTemp <> 0 Then
                                 nQuantity = nQuantityTemp
