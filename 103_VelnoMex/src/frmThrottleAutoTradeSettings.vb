@@ -6,9 +6,9 @@ Public Class frmThrottleAutoTradeSettings
 
     Protected Overrides Sub TranslateForm()
         Me.Text = TL("Trade Settings")
-        Me.lblCaption.Text = "End-of-day submit trades:"
-        Me.lblAfter.Text = "minutes after market close."
-        Me.lblbefore.Text = "minutes before market open."
+        Me.lblCaption.Text = TL("End-of-day submit trades:")
+        Me.lblAfter.Text = TL("minutes after market close.")
+        Me.lblbefore.Text = TL("minutes before market open.")
         Me.cmdCancel.Text = TL("&Cancel")
         Me.cmdOK.Text = TL("&OK")
 
