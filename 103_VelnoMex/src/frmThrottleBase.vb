@@ -134,6 +134,10 @@ Public Class frmThrottleBase
             LoadSettings()
 
             ' Ticks every 1000 ms on the UI thread.
+            If moThrottleBaseTimer IsNot Nothing Then
+                moThrottleBaseTimer.Stop()
+                moThrottleBaseTimer.Dispose()
+            End If
             moThrottleBaseTimer = New Timer
             moThrottleBaseTimer.Interval = 1000
             moThrottleBaseTimer.Enabled = True
@@ -202,8 +206,8 @@ Public Class frmThrottleBase
 
     ''' <summary>
     ''' Reads the switching setup from the controls. With no box checked, the method is
-    ''' enuSwitchBars. Non-numeric bars give 1. A bar count outside the Short range throws in
-    ''' CShort, which ends the method before the day and periodicity outputs are set.
+    ''' enuSwitchBars. Non-numeric bars give 1. A bar count outside the Integer range throws in
+    ''' CInt, which ends the method before the day and periodicity outputs are set.
     ''' </summary>
     Public Sub GetInterval(ByRef nSwitchingMethod As CPrivoTraMethodBase.enuSwitching, ByRef nNumbars As Integer, ByRef nDayOfWeek As DayOfWeek, ByRef nSwitchingPeriodicity As enuPeriodicity, ByRef nSwitchingCompression As Short)
         Const ksPROCEDURE As String = "GetInterval"
@@ -230,7 +234,7 @@ Public Class frmThrottleBase
             End If
 
             If IsNumeric(txtNumBars.Text.Trim) Then
-                nNumbars = CShort(txtNumBars.Text.Trim)
+                nNumbars = CInt(txtNumBars.Text.Trim)
             Else
                 nNumbars = 1
             End If
