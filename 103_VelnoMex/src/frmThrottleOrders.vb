@@ -35,7 +35,7 @@ Public Class frmThrottleOrders
 
     Public Sub Initialize(ByVal oDataManager As IDataManager, ByVal colTradesToClose As SortedList(Of String, TypeThrottleTrade), ByVal colTradesToEnter As SortedList(Of String, TypeThrottleTrade), ByVal bBaseThrottle As Boolean, ByVal oOTUtility As IOTUtility)
         Const sPROC_NAME As String = "Initialize"
-        Dim oIni As CIni
+        Dim oIni As CIni = Nothing
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -64,6 +64,8 @@ Public Class frmThrottleOrders
 
         Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(exc, VB.Err.Number, VB.Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        Finally
+            If oIni IsNot Nothing Then oIni.Dispose()
         End Try
     End Sub
 
