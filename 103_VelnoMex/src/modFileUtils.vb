@@ -78,6 +78,7 @@ Public Module modFileUtils
                                     (System.Runtime.InteropServices.Marshal.GetExceptionPointers, sTmp)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & Constants.vbCrLf & Constants.vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & Constants.vbCrLf & sTmp, False)
+            Throw
         End Try
     End Sub
 
