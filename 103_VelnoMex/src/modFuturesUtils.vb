@@ -246,7 +246,6 @@ Partial Public Module modFuturesUtils
             dNth = dTradeMonth ' benchmark for finding last nth
             bSeekingLast = True
             Do While dTradeMonth.Month = nMonth
-                dTradeMonth = dTradeMonth.AddDays(1)
                 If dTradeMonth.DayOfWeek = eDay Then
                     nToken = nToken + 1
                     dNth = dTradeMonth
@@ -255,6 +254,7 @@ Partial Public Module modFuturesUtils
                         Exit Do
                     End If
                 End If
+                dTradeMonth = dTradeMonth.AddDays(1)
             Loop
             ' Fewer than nNth matches in the month, as with LAST, returns the last match found.
             If bSeekingLast AndAlso dNth <> dTradeMonth Then
@@ -401,7 +401,6 @@ Partial Public Module modFuturesUtils
             dExpirationCalendarDate = dExpirationNthDay ' benchmark for finding last nth
             bSeekingLast = True
             Do While dExpirationNthDay.Month = nTradeMonth
-                dExpirationNthDay = dExpirationNthDay.AddDays(1)
                 If dExpirationNthDay.DayOfWeek = eDay Then
                     nDayOfWeek = nDayOfWeek + 1
                     dExpirationCalendarDate = dExpirationNthDay
@@ -410,9 +409,10 @@ Partial Public Module modFuturesUtils
                         Exit Do
                     End If
                 End If
+                dExpirationNthDay = dExpirationNthDay.AddDays(1)
             Loop
             If bSeekingLast AndAlso dExpirationCalendarDate <> dExpirationNthDay Then
-                Return dExpirationCalendarDate
+                dExpirationNthDay = dExpirationCalendarDate
             End If
             oDayType = enuDayType.enuCalendar
         End If
