@@ -232,10 +232,10 @@ Public Module modGraphUtils
 
 		sErr = String.Empty
 		Try
-			' A string longer than the buffer is cut to UBound - 1 characters, which leaves room
+			' A string as long as the buffer or longer is cut to UBound - 1 characters, which leaves room
 			' for the terminating 0. Example: "ABCDE" into a 4-byte array stores "AB" followed by
 			' 0.
-			If Len(sVal) > UBound(abyVal) + 1 Then sVal = Mid(sVal, 1, UBound(abyVal) - 1)
+			If Len(sVal) > UBound(abyVal) Then sVal = Mid(sVal, 1, UBound(abyVal) - 1)
 
 			lLen_Renamed = Len(sVal)
 			For i = 1 To lLen_Renamed
@@ -499,7 +499,7 @@ Public Module modGraphUtils
 				For nPI = 0 To 3
 					If bIsPI(nPI) Then
 
-						dDist = DisTypePoints(tyP1, tyR(nPI))
+						dDist = DisTypePoints(tyP1, tyPI(nPI))
 
 						If dDist < dMin Then
 							dMin = dDist
@@ -518,15 +518,14 @@ Public Module modGraphUtils
 
 			If Not bP2InRect Then
 				dMin = FLT_CEIL
-				' Ranking is by distance from tyP1 or tyP2 to the edge's first corner tyR(nPI),
-				' not to the intersection point tyPI(nPI).
+				' Ranking is by distance from tyP1 or tyP2 to the intersection point tyPI(nPI).
 				For nPI = 0 To 3
 					' The edge already chosen for tyPI1 is skipped unless it is the only hit. When
 					' P1 is inside, nNearSegment stays -1 and no edge is skipped. With a single
 					' hit and both ends outside, tyPI1 and tyPI2 get the same point.
 					If bIsPI(nPI) And (lIntersImage = 1 Or Not nPI = nNearSegment) Then
 
-						dDist = DisTypePoints(tyP2, tyR(nPI))
+						dDist = DisTypePoints(tyP2, tyPI(nPI))
 
 						If dDist < dMin Then
 							dMin = dDist
