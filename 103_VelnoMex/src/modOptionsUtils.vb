@@ -1252,7 +1252,7 @@ Partial Public Module modOptionsUtils
                 End If
                 '*** Do while the difference in price gets above 1 tick (1/2 the bid-ask).  Or
                 '*** until 20 iterations.
-            Loop While Math.Abs(fPriceOfHighValue - fPriceOfLowValue) >= fTickSize AndAlso nIterations < 20
+            Loop While Math.Abs(fPriceOfHighValue - fPriceOfLowValue) >= fTickSize AndAlso nUbound < 20
 
             ' Compare the target with the last price to determine direction
             bDirection = (fPriceOfHighValue > fPriceOfLowValue)
