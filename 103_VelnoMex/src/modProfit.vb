@@ -421,9 +421,9 @@ Public Module modProfit
                 dPow2TotalTrades = 1.0#
 
                 If (nProfitTrades < nTotalTrades - nProfitTrades) Then iUnprofitableTrades = nTotalTrades - nProfitTrades Else iUnprofitableTrades = nProfitTrades
-                ' The product includes iUnprofitableTrades - 1. When iUnprofitableTrades is 1 (at
-                ' most two trades), that factor is 0, so the first term is 0.
-                For iProfitableTrades = nTotalTrades To iUnprofitableTrades - 1 Step -1
+                ' The product runs from nTotalTrades down to iUnprofitableTrades + 1, so divided by
+                ' the factorial below it gives the binomial coefficient.
+                For iProfitableTrades = nTotalTrades To iUnprofitableTrades + 1 Step -1
                     dBinomialExp = dBinomialExp * iProfitableTrades
                 Next
                 dFactorial = modMathUtils.Factorial(nTotalTrades - iUnprofitableTrades)
