@@ -185,12 +185,13 @@ Public Module modSignals
             For i = 0 To nNumSig - 1
                 ' The compacted count is written back through nNumSig, and anSig and anRec are
                 ' resized here before the loop reads them.
-                If anRec(i) > nLastRec Then
+                If anRecSrc(i) > nLastRec Then
                     anSig(nDst) = anSigSrc(i)
                     anRec(nDst) = anRecSrc(i)
+                    nLastRec = anRecSrc(i)
                     nDst += 1
                 Else '-- recordnumber unchanged, combine signals
-                    anSig(nDst - 1) = anSig(nDst - 1) Or anSig(i)
+                    anSig(nDst - 1) = anSig(nDst - 1) Or anSigSrc(i)
                 End If
             Next i
             nNumSig = nDst
@@ -592,6 +593,8 @@ Public Module modSignals
         Try
 
             Dim lMask As Long = lSig And SIG_ORDER_MASK
+            ' A cancelled entry keeps its entry bit, so the canceled bit names the order alone.
+            If (lSig And SIG_ORDER_CANCELED) <> 0 Then lMask = SIG_ORDER_CANCELED
             ' The four order bits are matched as one value, so a combination such as enter-long
             ' plus exit-long falls to Unknown.
             Select Case lMask
@@ -774,21 +777,21 @@ Public Module modSignals
             sName = ""
             sExitName = ""
 
-            ' Each flag is tested by equality with its whole constant, so the multi-bit cloaked
-            ' codes match only when all their bits are present.
+            ' Each flag is tested by equality with its whole constant, and the cloaked codes are
+            ' compared against the whole exit field.
             If (lSig And &H1) = &H1 Then sName = sName & "LONG "
             If (lSig And SIG_XLONG) = SIG_XLONG Then sName = sName & "XL "
             If (lSig And SIG_PENDING_LONG) = SIG_PENDING_LONG Then sName = sName & "PL "
             If (lSig And SIG_TRADING_LONG) = SIG_TRADING_LONG Then sName = sName & "TL "
             If (lSig And SIG_ORDER_ENTER_LONG) = SIG_ORDER_ENTER_LONG Then sName = sName & "OL "
-            If (lSig And SIG_CLOAKED_LONG) = SIG_CLOAKED_LONG Then sName = sName & "CLOAKED-LONG "
+            If (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_LONG Then sName = sName & "CLOAKED-LONG "
 
             If (lSig And &H2) = &H2 Then sName = sName & "SHORT "
             If (lSig And SIG_XSHORT) = SIG_XSHORT Then sName = sName & "XS "
             If (lSig And SIG_PENDING_SHORT) = SIG_PENDING_SHORT Then sName = sName & "PS "
             If (lSig And SIG_TRADING_SHORT) = SIG_TRADING_SHORT Then sName = sName & "TS "
             If (lSig And SIG_ORDER_ENTER_SHORT) = SIG_ORDER_ENTER_SHORT Then sName = sName & "OS "
-            If (lSig And SIG_CLOAKED_SHORT) = SIG_CLOAKED_SHORT Then sName = sName & "CLOAKED-SHORT "
+            If (lSig And SIG_EXIT_MASK) = SIG_CLOAKED_SHORT Then sName = sName & "CLOAKED-SHORT "
 
             If (lSig And &H4) = &H4 Then sName = sName & "RESET "
             ' Bit &H8 is both SIG_ENTER and SIG_NONETRIGGERED, and it is always printed as ENTER.
