@@ -1368,7 +1368,7 @@ Public Module modUtility
             ' ascending order under the comparison Array.BinarySearch makes between a bar and
             ' dDate. Exact matches are not capped. With bExactMatch False, a miss becomes the
             ' following bar, or the last bar when dDate is past the end.
-            nResult = Array.BinarySearch(atBars, dDate)
+            nResult = Array.BinarySearch(atBars, 0, nNumBars, dDate)
             If nResult < 0 AndAlso Not bExactMatch Then
                 nResult = Not nResult
                 If nResult >= nNumBars Then nResult = nNumBars - 1
@@ -1392,11 +1392,10 @@ Public Module modUtility
         Dim e As String = String.Empty
         Dim nResult As Integer
         Try
-            ' adDate must be in ascending order. The search covers the whole array, not just the
-            ' first nNumBars entries. Only a miss is capped, so an exact match can return any
-            ' index in the array. With duplicate dates, any one of the equal entries may be
-            ' returned, not necessarily the first.
-            nResult = Array.BinarySearch(adDate, dDate)
+            ' adDate must be in ascending order. The search covers only the first nNumBars
+            ' entries, so an exact match returns an index below nNumBars. With duplicate dates,
+            ' any one of the equal entries may be returned, not necessarily the first.
+            nResult = Array.BinarySearch(adDate, 0, nNumBars, dDate)
             ' With bExactMatch True, a miss is returned as the negative complement unchanged, so
             ' callers must test for a value below zero.
             If nResult < 0 AndAlso Not bExactMatch Then
