@@ -46,7 +46,9 @@ Public Class CBitEncoder
             moStream = New MemoryStream(nMaxSize)
             moWrite = New BinaryWriter(moStream)
          Catch eError As Exception
-            moWrite.Close()
+            If moWrite IsNot Nothing Then
+               moWrite.Close()
+            End If
             mbHasError = True
          End Try
       Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError) = True
@@ -84,9 +86,9 @@ Public Class CBitEncoder
    Public Sub Encode(ByVal nNumBits As Integer, ByVal nInt As Integer)
       Dim sNativeError As String = String.Empty
       Try
-         ' An Integer shift uses only the low 5 bits of its count, so nNumBits must be 1 to 31.
+         ' The value is an Integer, so nNumBits must be 1 to 31.
          ' For example, 5 bits gives a maximum of 31.
-         Dim lMaxValue As Integer = ((1 << nNumBits) - 1)
+         Dim lMaxValue As Long = ((1L << nNumBits) - 1)
          If mbHasError = True Then
             Return
          End If
@@ -159,11 +161,14 @@ Public Class CBitEncoder
          mlBits = 0
          mnCurBit = 0
          mbHasError = False
+         moRead = Nothing
          Try
             moStream = New MemoryStream(aByte)
             moRead = New BinaryReader(moStream)
          Catch eError As Exception
-            moRead.Close()
+            If moRead IsNot Nothing Then
+               moRead.Close()
+            End If
             mbHasError = True
          End Try
       Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeError) = True
