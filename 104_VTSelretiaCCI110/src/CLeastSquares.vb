@@ -135,9 +135,9 @@ Public Class CLeastSquares
 					fData = afData(nNdxRec)
 					nCount += 1
 					fSumX += nNdxRec											' Actually, we generate this on the fly, but real guys would use it
-					' This is an Integer product, so an index above 46340 overflows and raises an
-					' exception.
-					fSumX2 += nNdxRec * nNdxRec							' From Math.Pow(): "Use of this method to calculate squares and cubes is not recommended; instead, multiply the number by itself." (Dah!)
+					' This product is taken in Double, so a large index does not overflow the
+					' Integer range.
+					fSumX2 += CDbl(nNdxRec) * nNdxRec							' From Math.Pow(): "Use of this method to calculate squares and cubes is not recommended; instead, multiply the number by itself." (Dah!)
 					fSumY += fData
 					fSumY2 += fData * fData
 					fSumXY += nNdxRec * fData
