@@ -435,7 +435,7 @@ Public Class CMultiLines
         Try
             Dim nCurrent As Integer = nStart
             'Lines
-            If oDYObj Is Nothing Or oDYObj.Length < 1 Then
+            If oDYObj Is Nothing OrElse oDYObj.Length < 1 Then
                 bError = True
             Else
                 Dim nNumStrings As Integer
@@ -640,13 +640,13 @@ Public Class CMultiLines
         Dim sNaErrStack As String = String.Empty
         Try
             Dim nCurrent As Integer = nStart
-            Dim omStream As New System.IO.MemoryStream(oDYObj)
+            Dim omStream As New System.IO.MemoryStream(If(oDYObj, New Byte() {}))
             Dim omReader As New System.IO.BinaryReader(omStream)
 
             Try
 
                 'Lines
-                If oDYObj Is Nothing Or oDYObj.Length < 1 Then
+                If oDYObj Is Nothing OrElse oDYObj.Length < 1 Then
                     bError = True
                 Else
                     Dim nNumStrings As Integer
@@ -695,7 +695,7 @@ Public Class CMultiLines
                     Next
 
                     'Strings
-                    nStrings = omReader.ReadInt16
+                    nStrings = If(bError, 0, omReader.ReadInt16)
                     nNumStrings = nStrings - 1
                     nCurrent += 1
                     ReDim manXStr(nNumStrings)
