@@ -345,7 +345,7 @@ ErrorHandler:
             ' The records passed in must be the pattern's own start and end, or the offsets decode
             ' to the wrong bars.
             oBlob = CBlob.DecodeBlob(tResult.anBlobData, nStartRec, nEndRec, oDP.NumRec)
-            If oBlob.bHasError Then Exit Sub
+            If oBlob Is Nothing OrElse oBlob.bHasError Then Exit Sub
             Call DrawPatternLines(oBlob, nStartRec, nEndRec, _
                     tResult.nDirection, tResult.nType, oLines, oData, oIndicatorLib)
             oLines.PlotPriceMultiLine(manLineColor, manLineStyle, manLineWidth, oPlot)
@@ -826,7 +826,7 @@ ErrorHandler:
                         nMaxLength <= MyBase.ParameterValue(enuPARMS.enuParmMaxDistPnts) And _
                         bLenOK Then
                     ' correlation coef depracated
-                    Call modCommonPattern.AddNewPattern(eTerm, sBreakType, sSlope, sNumPivots, _
+                    Call modCommonPattern.AddNewPattern(eTerm, sExpiredType, sSlope, sNumPivots, _
                             sKey, Me.PatternDescription(sKey), msName, _
                             tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec, _
                             CPatternBase.enuPatternType.Expired, _
