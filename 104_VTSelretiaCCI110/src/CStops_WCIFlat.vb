@@ -54,13 +54,13 @@ Public Class CStops_WCIFlat
             Dim arr_Bands() As Single = New Single(nCCILength - 1) {}
 
 
-            Dim lStartRec As Integer = Math.Max(lEntryRec + 1, 2 * nCCIHistoryLength)
-
             Dim fBandAmount As Single
             fBandAmount = ParameterValue(2)
 
             nCCIHistoryLength = ParameterValue(0)
             If nCCIHistoryLength < 2 Then Exit Sub
+
+            Dim lStartRec As Integer = Math.Max(lEntryRec + 1, 2 * nCCIHistoryLength)
 
             arrHigh = oDP.ArrHigh : arrLow = oDP.ArrLow : arrClose = oDP.ArrClose
 
