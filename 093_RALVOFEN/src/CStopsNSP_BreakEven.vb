@@ -352,7 +352,7 @@ Public Class CStopsNSP_BreakEven
 
             If mnUnit = ZenveLor.enuPriceUnit.enuPriceUnitATR Then
 
-                Dim fATR As Single = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(2)))
+                Dim fATR As Single = oDP.ATREx(lEntryRec, CInt(mafParamValue(2)))
 
                 If (fATR > -1.0E+38) And (fATR < 1.0E+38) And (fATR > 0) Then
                     mafParamValue(0) = fPriceDiff / fATR
@@ -456,9 +456,9 @@ Public Class CStopsNSP_BreakEven
                 Case ZenveLor.INSStops.enuEntryCalcOptions.enuHighLow
 
                     If bLong Then
-                        fEntryValue = oDP.High(lEntryRec - 1)
-                    Else
                         fEntryValue = oDP.Low(lEntryRec - 1)
+                    Else
+                        fEntryValue = oDP.High(lEntryRec - 1)
                     End If
 
             End Select

@@ -252,7 +252,7 @@ Public Class CStopsNSP_TrailingProfit
       fCushion = CSng(IIf(bLong, fStopLevel - fEntryValue, fEntryValue - fStopLevel))
 
       If mnUnit = enuPriceUnit.enuPriceUnitATR Then
-        fATR = oDP.ATREx(lEntryRec - 1, mafParamValue(2))
+        fATR = oDP.ATREx(lEntryRec, mafParamValue(2))
         If fATR > -1.0E+38 And fATR < 1.0E+38 And fATR > 0 Then
           mafParamValue(0) = fCushion / fATR
         End If

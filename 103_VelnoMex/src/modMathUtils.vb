@@ -251,12 +251,17 @@ Public Module modMathUtils
 
         Dim sNatErrMsg As String = String.Empty
         Dim nDecimals As Integer
+        Dim dNumber As Decimal
 
         Try
             ' Shifts the decimal point until the fraction is within 1E-8, capped at 8 digits. For
-            ' example, 1.25 becomes 12.5 and then 125, giving 2; whole numbers give 0.
-            Do While nDecimals < 8 And Math.Abs(fNumber - Math.Floor(fNumber)) > 0.00000001
-                fNumber = fNumber * 10
+            ' example, 1.25 becomes 12.5 and then 125, giving 2; whole numbers give 0. The shifts
+            ' are exact in Decimal, and a Single price is taken at its own 7 digits, so 1.1 gives 1.
+            ' Decimal holds numbers below 1E28; larger ones are whole, and NaN has no decimals: 0.
+            If Not (Math.Abs(fNumber) < 1.0E+28) Then Return 0
+            If CDbl(CSng(fNumber)) = fNumber Then dNumber = CDec(CSng(fNumber)) Else dNumber = CDec(fNumber)
+            Do While nDecimals < 8 And Math.Abs(dNumber - Math.Floor(dNumber)) > 0.00000001D
+                dNumber = dNumber * 10
                 nDecimals = nDecimals + 1
             Loop
 
