@@ -320,11 +320,16 @@ Public Module modMathUtils
 
         Dim NATIVEEXCSTACK As String = String.Empty
         Dim nNumDecimals As Integer
+        Dim dNumber As Decimal
 
         Try
-            ' Multiply the number by 10 until it is an integer
-            While ((nNumDecimals < CONST_MAX_DECIMALS And Math.Abs(fNumber - Math.Floor(fNumber)) > CONST_EPSILON))
-                fNumber *= 10
+            ' Multiply the number by 10 until it is an integer. The shifts are exact in Decimal,
+            ' and a Single price is taken at its own 7 digits, so 1.1 gives 1.
+            ' Decimal holds numbers below 1E28; larger ones are whole, and NaN has no decimals: 0.
+            If Not (Math.Abs(fNumber) < 1.0E+28) Then Return 0
+            If CDbl(CSng(fNumber)) = fNumber Then dNumber = CDec(CSng(fNumber)) Else dNumber = CDec(fNumber)
+            While ((nNumDecimals < CONST_MAX_DECIMALS And Math.Abs(dNumber - Math.Floor(dNumber)) > CONST_EPSILON))
+                dNumber *= 10
                 nNumDecimals += 1
             End While
 
