@@ -209,6 +209,8 @@ Public Class CThread
     ''' procedure.
     ''' </summary>
     Public Sub StartThread(ByVal oThreadProc As ThreadStart)
+        mbStop = False
+        mbCanceled = False
         moThread = New Thread(oThreadProc)
         moThread.Name = msName
         moThread.Start()
@@ -292,7 +294,7 @@ Public Class CThreadPool
         End Get
         Set(ByVal Value As Integer)
             ' Only the first nonzero value is kept; later ones are ignored while it is set.
-            If mnLastErrNumber = 0 Then mnLastErrNumber = Value
+            Interlocked.CompareExchange(mnLastErrNumber, Value, 0)
         End Set
     End Property
     Public Shared Property MaxLockTime() As Integer
