@@ -1010,7 +1010,7 @@ Public Class CPatternTrendlines3
                     nMaxGap <= ParameterValue(enuPARMS.enuParmMaxDistPnts) And
                     bSlopeTestOK Then
 
-                    AddNewPattern(nNewPivotTerm, sType, sSlope, sNumPivots, sKey,
+                    AddNewPattern(nNewPivotTerm, sPatternCode, sSlope, sNumPivots, sKey,
                                   PatternDescription(sKey), msName,
                                   tKey.nStartRec, oTL.IndexFoundAt, tKey.nEndRec,
                                   enuPatternType.enuPatternExpired, 0, oBlob,
