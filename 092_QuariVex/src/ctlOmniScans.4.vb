@@ -275,14 +275,12 @@ Partial Public Class ctlOmniScans
 
             Call EnableCriteriaRuleButtons()
 
-            lvCriteriaRules.EndUpdate()
-
         Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, False)
 
         Finally
-
+            lvCriteriaRules.EndUpdate()
         End Try
 
     End Sub

@@ -465,11 +465,7 @@ Partial Public Class ctlOmniScans
                     DisplayCompileErrors(sRule)
                 End If
             End If
-            ' This early return restores the cursors itself because the common cleanup at the end
-            ' is skipped.
             If oCriteriaRule.IsBlankRule Then
-                goMouse.Done()
-                Cursor.Current = Cursors.Default
                 Return False
             End If
 
@@ -479,6 +475,8 @@ Partial Public Class ctlOmniScans
             End If
 
         Finally
+            Cursor.Current = Cursors.Default
+            goMouse.Done()
         End Try
 
         Me.ctlNSTreeview.RefreshSymbolCount(False)
@@ -488,8 +486,6 @@ Partial Public Class ctlOmniScans
         SaveScanSortValues(Me.SelectedList)
         RaiseEvent ListRecalculated(Me.SelectedList.ListID)
 
-        Cursor.Current = Cursors.Default
-        goMouse.Done()
         Return bCompileError
     End Function
 

@@ -461,6 +461,8 @@ Partial Public Class ctlOmniScansV2
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, False)
+        Finally
+            IsProcessing = False
         End Try
 
     End Sub
@@ -561,7 +563,7 @@ Partial Public Class ctlOmniScansV2
                     ' oGroup is set here because the group branch above exits whenever
                     ' DuplicateGroup returns Nothing.
                     oTempList = goSymbolListManager.AddSymbolList(oListFolder, enuListType.enuCustomGroup, oGroup.Symbol)
-                    oTempList.ListName = oGroup.DisplayName ' Use NSTGroupsCClass to Generate the group name
+                    If oTempList IsNot Nothing Then oTempList.ListName = oGroup.DisplayName ' Use NSTGroupsCClass to Generate the group name
 
                 ElseIf SelectedList.IsStatic = True OrElse bAsTechnical = False Then
                     'Is the cloned list.
@@ -620,6 +622,8 @@ Partial Public Class ctlOmniScansV2
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, False)
+        Finally
+            IsProcessing = False
         End Try
 
     End Sub

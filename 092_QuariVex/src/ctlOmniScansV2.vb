@@ -300,6 +300,7 @@ Partial Public Class ctlOmniScansV2
             If Not IsInitialized Then Exit Sub
 
             ctlNSTreeview.LoadingTreeview = True
+            Try
 
             ' Only this folder's child nodes are cleared and rebuilt, and the rest of the tree is
             ' left as it is.
@@ -308,7 +309,9 @@ Partial Public Class ctlOmniScansV2
             AddListNodes(oFolderNode, oFolderNode.Folder.Lists)
             ctlNSTreeview.RefreshSymbolCount(False)
 
+            Finally
             ctlNSTreeview.LoadingTreeview = False
+            End Try
             goFundamentalScans.RaiseFieldsUpdatedEvent()
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -327,13 +330,16 @@ Partial Public Class ctlOmniScansV2
 
             If IsInitialized Then
                 ctlNSTreeview.LoadingTreeview = True
+                Try
 
                 oFolderNode = FindGroupsFolderNode()
                 oFolderNode.Nodes.Clear()
                 AddListNodes(oFolderNode, oFolderNode.Folder.Lists)
                 ctlNSTreeview.RefreshSymbolCount(False)
 
+                Finally
                 ctlNSTreeview.LoadingTreeview = False
+                End Try
             End If
             ' This is raised whether or not the tree was rebuilt.
             goFundamentalScans.RaiseFieldsUpdatedEvent()
