@@ -686,10 +686,10 @@ Friend Class ctlThrottleOrders
                             ' lots of 100, 320 becomes 300, 150 becomes 200 and 250 becomes 200,
                             ' so the result can be above the floored quantity.
                             nRound = CInt(nQty / nIncrements) * nIncrements
-                            If bAllowOddLots Then
+                            If Not bAllowOddLots Then
                                 nQty = nRound
                             Else
-                                ' With bAllowOddLots False and a rounded size of zero, the
+                                ' With bAllowOddLots True and a rounded size of zero, the
                                 ' unrounded quantity is kept instead.
                                 If nRound <> 0 Then
                                     nQty = nRound

@@ -19,7 +19,7 @@ Public Class frmMeanStrength
 
     ''' <summary>
     ''' Only Max Symbols is checked; the three indicator names are accepted as typed, even empty. If
-    ''' the catch runs, the function returns the default False and leaves sErrorMsg unchanged.
+    ''' the catch runs, the function returns the default False with the exception's message.
     ''' </summary>
     Public Overrides Function ValidateCustomData(ByRef sErrorMsg As String) As Boolean
         Dim sNativeStack As String = String.Empty
@@ -43,6 +43,7 @@ Public Class frmMeanStrength
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+            sErrorMsg = "Please check the entered values: " & ex.Message
         End Try
     End Function
 

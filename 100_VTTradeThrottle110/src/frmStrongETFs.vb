@@ -39,6 +39,7 @@ Public Class frmStrongETFs
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                         "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+            sErrorMsg = "Please check the entered values: " & ex.Message
         End Try
     End Function
 
