@@ -126,7 +126,7 @@ namespace JetSqlite
             switch (d.Trim())
             {
                 case "TEXT": case "VARCHAR": case "CHAR": return Text;
-                case "LONGTEXT": return Memo;
+                case "LONGTEXT": case "MEMO": return Memo;
                 case "TINYINT": return Byte;
                 case "SMALLINT": return Integer;
                 case "INT": case "INTEGER": case "COUNTER": return Long;
