@@ -69,4 +69,39 @@ Public Class ScanTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A fundamental field's range as the fundamentals update stores it and the range finder reads
+    ''' it: 101 points, point n at n percent of the values, also for a count that is no multiple of 100.
+    ''' </summary>
+    <Fact>
+    Public Sub FundamentalDataPointsSpanTheValues()
+        moFolder.InitializeOmniScans()
+        Dim oSymbols As CClientDatabase = modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock)
+        Try
+            For n As Integer = 1 To 199
+                oSymbols.CheckAddSymbol(New TypeSymbol("PE" & n, "US", "NYSE", enuSymbolType.enuSymbolTypeStock), True, "PE" & n)
+                Using oCommand As New OleDb.OleDbCommand("UPDATE Symbols SET PE = ? WHERE Symbol = ?", goSymbolListManager.DBSystemLists.Connection)
+                    oCommand.Parameters.AddWithValue("PE", n)
+                    oCommand.Parameters.AddWithValue("Symbol", "PE" & n)
+                    oCommand.ExecuteNonQuery()
+                End Using
+            Next
+            Dim oScans As New CFundamentalScans(enuSymbolType.enuSymbolTypeStock)
+            Dim atFields() As TypeOmniField = Nothing
+            oScans.GetFields(atFields)
+            oScans.UpdateFieldDataPoints(atFields.First(Function(t) t.sAbbreviation = "PE"))
+            oScans.RaiseFieldsUpdatedEvent()
+            oScans.GetFields(atFields)
+            Dim adPoints() As Double = atFields.First(Function(t) t.sAbbreviation = "PE").adPointValues
+            Assert.Equal(101, adPoints.Length)
+            Assert.Equal(100.0, goSymbolListManager.GetDataPointValue(adPoints, 50))
+            Assert.Equal(199.0, adPoints(100))
+        Finally
+            ' The other tests' symbol lists hold only the made symbols.
+            Using oCommand As New OleDb.OleDbCommand("DELETE FROM Symbols WHERE PE IS NOT NULL", goSymbolListManager.DBSystemLists.Connection)
+                oCommand.ExecuteNonQuery()
+            End Using
+        End Try
+    End Sub
+
 End Class

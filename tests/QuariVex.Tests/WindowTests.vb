@@ -81,4 +81,27 @@ Public Class WindowTests
         End Using
     End Sub
 
+    ''' <summary>"All Symbols" holds the indexes and the stocks in one order, so a stock is found after an index.</summary>
+    <Fact>
+    Public Sub SymbolLookupFindsAStockBesideAnIndex()
+        moFolder.InitializeOmniScans()
+        modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock).CheckAddSymbol(New TypeSymbol("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock), True, "ACME Corp")
+        Dim tIndex As New TypeSymbol("SPX", "US", "INDEX", enuSymbolType.enuSymbolTypeIndex)
+        Dim oIndexes As CClientDatabase = modDataGlobal.goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeIndex)
+        oIndexes.CheckAddSymbol(tIndex, True, "S&P 500")
+        Try
+            Using oForm As New Form
+                Dim oLookup As New ctlNSSymbolLookup With {.Dock = DockStyle.Fill}
+                oForm.Controls.Add(oLookup)
+                oLookup.Initialize()
+                oForm.Show()
+                oLookup.Controls.Find("txtSearchText", True).Single().Text = "AC"
+                Application.DoEvents()
+                Assert.Equal({"ACME"}, oLookup.SelectedItems.Select(Function(i) i.Text))
+            End Using
+        Finally
+            oIndexes.DeleteSymbol(tIndex)
+        End Try
+    End Sub
+
 End Class

@@ -85,6 +85,27 @@ Public Class TrendLineTests
     End Sub
 
     ''' <summary>
+    ''' Entry at the extreme of the bar before (as the stop draws it): a long takes bar 0's low,
+    ''' 99.5, so the threshold is 101.5 (reached on bar 2) and the stop 100, which bar 6 breaks.
+    ''' </summary>
+    <Fact>
+    Public Sub TheBreakEvenStopOfALongEnteredAtTheExtremeTakesThePreviousLow()
+        Dim oDP As New CMadeDP({New Single() {100, 100.5, 99.5, 100}, New Single() {100, 101, 99.5, 100.5}, New Single() {100.5, 101.5, 100.2, 101},
+                                New Single() {101, 102.5, 100.8, 102}, New Single() {102, 103, 101, 102.5}, New Single() {102.5, 102.8, 100.4, 100.6}, New Single() {100.6, 101, 99, 99.5}})
+        Dim oStop As CStopBase = CType(Create("RALVOFEN.nsl.dll", "RALVOFEN.CStopsNSP_BreakEven"), CStopBase)
+        oStop.Unit = enuPriceUnit.enuPriceUnitPoints
+        oStop.EntryCalcOption = INSStops.enuEntryCalcOptions.enuHighLow
+        Dim tExit As INSStops.TypeExitInfo
+        tExit.nExitBar = 6
+        oStop.CalculateExit(True, oDP, Nothing, 1, 100, False, Nothing, Nothing, tExit)
+
+        Assert.Equal(101.5F, tExit.fThreshold, 3)
+        Assert.Equal(100.0F, tExit.fCurrentLossLevel, 3)
+        Assert.Equal(2, tExit.nActiveBar)
+        Assert.Equal(6, tExit.nExitBar)
+    End Sub
+
+    ''' <summary>
     ''' Momentum of 1 bar is 100 times the close over the one before: closes made so that it runs
     ''' 100 plus the trend line, on the system's center of 100. The line starts under 100 and is at
     ''' 103 when it breaks, crossing the center as the filter asks.

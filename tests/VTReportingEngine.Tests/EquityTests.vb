@@ -94,6 +94,22 @@ Public Class EquityTests
     End Sub
 
     ''' <summary>
+    ''' Dollar to Equity invests its base amount in the first trade: $1,000 buys 100 shares at 10,
+    ''' sold at 12 (+200).
+    ''' </summary>
+    <Fact>
+    Public Sub DollarToEquityInvestsTheBaseAmountInTheFirstTrade()
+        ProgramFolder.NewFolder()
+        Dim oMarket As New CMadeMarket(10, 11, 12, 20, 19, 18, 18)
+        oMarket.Trade(0, 2)
+        Dim aoCalc() As CAnswers = Nothing
+        Dim aoStats() As CEquityStatistics = Nothing
+        Dim oEquity As CEquity = oMarket.Run(CMadeMarket.Parameters(), aoCalc, aoStats, "Dollar to Equity", 1000)
+
+        Assert.Equal(10200, aoStats(Method(oEquity, "Dollar to Equity")).dblEndingEquity, 3)
+    End Sub
+
+    ''' <summary>
     ''' The order limits: $5,000 capped at 20% of $10,000 equity is $2,000, cut to whole hundreds of
     ''' shares at $7 (200 shares, $1,400); a $1,500 minimum then cancels it.
     ''' </summary>

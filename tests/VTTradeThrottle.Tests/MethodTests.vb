@@ -198,6 +198,32 @@ Public Class MethodTests
     End Sub
 
     ''' <summary>
+    ''' Two funds tied on a score of thousands (XLK and XLE both close at 5000) both rank ahead of
+    ''' XLF (20), so the groups of both are bought.
+    ''' </summary>
+    <Fact>
+    Public Sub StrongETFsRanksFundsTiedOnALargeScore()
+        NewFolder()
+        WithFormulas()
+        Dim oMarket As New CMadeMarket
+        oMarket.AddStock("XLK", 4900, 5000)
+        oMarket.AddStock("XLE", 4900, 5000)
+        oMarket.AddStock("XLF", 19, 20)
+        Dim oMethod As New CThrottle_StrongETFs
+        Dim oForm As frmStrongETFs = Started(Of frmStrongETFs)(oMethod, oMarket.DataManager, Symbol("JPM", "XLF"), Symbol("XOM", "XLE"), Symbol("AAPL", "XLK"))
+        Ctl(Of RadioButton)(oForm, "optMultiETFs").Checked = True
+        Ctl(Of TextBox)(oForm, "txtMultiETFs").Text = "XLF, XLK, XLE"
+        Ctl(Of TextBox)(oForm, "txtMaxETFs").Text = "2"
+        Ctl(Of TextBox)(oForm, "txtETFSelector").Text = "Close"
+
+        Dim colTrades As New List(Of TypeThrottleTrade), sDebug As String = "", sError As String = ""
+        Assert.True(oMethod.GetSymbolsToTrade(0, colTrades, sDebug, sError), sError & LoggedErrors())
+        Assert.Equal({"AAPL", "XOM"}, colTrades.Select(Function(t) t.oSymbol.sSymbol).OrderBy(Function(s) s).ToArray())
+        oForm.Close()
+        Assert.Equal("", LoggedErrors())
+    End Sub
+
+    ''' <summary>
     ''' Mean Strength scores each group by its symbols' mean formula value (a blank formula counts
     ''' 0 of the three): "ES Tech" (60 and 30) 15, "NQ" (30) 10; it trades the contract each group's
     ''' first word names, strongest first, as many as Max Symbols allows.

@@ -110,6 +110,24 @@ Public Class DatabaseTests
         End Try
     End Sub
 
+    ''' <summary>A database upgrade script's create line without a primary key makes its table.</summary>
+    <Fact>
+    Public Sub UpgradeScriptCreatesATableWithoutAKey()
+        Dim sPath As String = Path.Combine(NewProgramFolder(), "Upgrade.otd")
+        Using oIni As New CIni(sPath)
+            oIni.SaveData("Web", "PingTimeout", 12)
+        End Using
+
+        Dim oConnection As New CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sPath)
+        oConnection.Open()
+        Try
+            oConnection.UpdateDatabaseDef(New StringReader("Upgrade" & vbLf & "C|Notes||1|Note|T|50|"), "|"c)
+            Assert.True(oConnection.TableExists("Notes"))
+        Finally
+            oConnection.Close()
+        End Try
+    End Sub
+
     ''' <summary>CUtility creates a profile's results database with its tables when it is missing.</summary>
     <Fact>
     Public Sub ResultsDatabaseIsCreatedForAProfile()
