@@ -213,23 +213,26 @@ Partial Public Class CPaperClient
                 ' Passing both the submission record and the current record lets the readiness
                 ' check treat the submission bar specially.
                 If IsOrderReady(oOrder, oDP.TradePeriod(oDP.Periodicity, oDP.Compression), dDate, nRec, nRec2, dEstimatedClosePrice, dEstimatedLowPrice, dEstimatedHighPrice) Then
+                    ' The line is made before the order runs: the fill that closes a position can
+                    ' release the symbol's data, whose bars then read as empty.
+                    Dim sExecuted As String = String.Format("{0} {1}/{2}: Order executed. CurrentDate={3}, RecDate={4}, LastDPDate={5}, Open={6}, DPOpen={7}, Close={8}, DPClose={9}, Volume={10}, nRec={11}, OrderRec={12}, EndRec={13}, NumRec={14}",
+                                   COrderUtils.MultiLegOrderDescription(oOrder),
+                                   CInt(oDP.Periodicity),
+                                   oDP.Compression,
+                                   dCurrentDate,
+                                   dDate,
+                                   oDP.Date(oDP.NumRec - 1),
+                                   Math.Round(dEstimatedOpenPrice, 3),
+                                   Math.Round(oDP.Open(oDP.NumRec - 1), 3),
+                                   Math.Round(dEstimatedClosePrice, 3),
+                                   Math.Round(oDP.Close(oDP.NumRec - 1), 3),
+                                   oDP.Volume(oDP.NumRec - 1),
+                                   nRec2,
+                                   nRec,
+                                   nEndRec,
+                                   oDP.NumRec)
                     If ExecuteOrder(oOrder, asSymbols, anSymbolType, anOrderAction, afOrderQuantity, aoOptionContracts, oDP, nRec, dCurrentDate, dDate, adOpenPrice, adClosePrice, adLowPrice, adHighPrice) Then
-                        modOTError.Log("{0} {1}/{2}: Order executed. CurrentDate={3}, RecDate={4}, LastDPDate={5}, Open={6}, DPOpen={7}, Close={8}, DPClose={9}, Volume={10}, nRec={11}, OrderRec={12}, EndRec={13}, NumRec={14}",
-                                       COrderUtils.MultiLegOrderDescription(oOrder),
-                                       CInt(oDP.Periodicity),
-                                       oDP.Compression,
-                                       dCurrentDate,
-                                       dDate,
-                                       oDP.Date(oDP.NumRec - 1),
-                                       Math.Round(dEstimatedOpenPrice, 3),
-                                       Math.Round(oDP.Open(oDP.NumRec - 1), 3),
-                                       Math.Round(dEstimatedClosePrice, 3),
-                                       Math.Round(oDP.Close(oDP.NumRec - 1), 3),
-                                       oDP.Volume(oDP.NumRec - 1),
-                                       nRec2,
-                                       nRec,
-                                       nEndRec,
-                                       oDP.NumRec)
+                        modOTError.Log("{0}", sExecuted)
 
                         ' The whole order is recorded as filled at the estimated close, which
                         ' is the net close for a multi-leg order, not at the per-leg fill
