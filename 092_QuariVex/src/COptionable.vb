@@ -2316,22 +2316,18 @@ Public Class COptionable
 
          SyncLock (moHistoryLock)
 
+            nWhere = Array.BinarySearch(matHistory, dOnDate)
+            If nWhere < 0 Then
+               nWhere = (Not nWhere) - 1
+            End If
             ' The live price and rate are used only together. If either one is 0, both come from
             ' the history record.
             If mfUnderlyingPrice <> 0 AndAlso mfInterestRate <> 0 Then
                fStockPrice = mfUnderlyingPrice
                fInterestRate = mfInterestRate
-               nWhere = Array.BinarySearch(matHistory, dOnDate)
-               If nWhere < 0 Then
-                  nWhere = (Not nWhere) - 1
-               End If
             Else
-               nWhere = Array.BinarySearch(matHistory, dOnDate)
-               If nWhere < 0 Then
-                  nWhere = (Not nWhere) - 1
-                  If nWhere < 0 Then      ' earlier than the first record
-                     Return 0    ' failure
-                  End If
+               If nWhere < 0 Then      ' earlier than the first record
+                  Return 0    ' failure
                End If
                fInterestRate = matHistory(nWhere).fInterestRate
             End If

@@ -321,10 +321,12 @@ Public Class CTradeEqualizer
                             End If
                         End If
                     End If
-                    If oTrade.dLastPrice > 0 Then dAvgPLPercent += dWithPLPercent
-                    ' dShortPLPercent holds the largest distance and dMinPLPercent the smallest.
-                    If oTrade.dLastPrice > 0 Then dShortPLPercent = Math.Max(dShortPLPercent, dWithPLPercent)
-                    If oTrade.dLastPrice > 0 Then dMinPLPercent = Math.Min(dMinPLPercent, dWithPLPercent)
+                    If oTrade.dLastPrice > 0 Then
+                        dAvgPLPercent += dWithPLPercent
+                        ' dShortPLPercent holds the largest distance and dMinPLPercent the smallest.
+                        dShortPLPercent = Math.Max(dShortPLPercent, dWithPLPercent)
+                        dMinPLPercent = Math.Min(dMinPLPercent, dWithPLPercent)
+                    End If
                 End If
             Next
             dTotalFunds = dLongFunds + dShortFunds

@@ -424,13 +424,15 @@ Public Class CTradeThrottle
 
                                 End If
 
-                                If .dLastPrice > 0.0R Then dTotalChokePcnt += dOptionChoke
+                                If .dLastPrice > 0.0R Then
+                                    dTotalChokePcnt += dOptionChoke
 
-                                ' dActiveMinChoke tracks the widest position distance and
-                                ' dActiveMaxChoke the narrowest, both starting from the choke
-                                ' setting.
-                                If .dLastPrice > 0.0R Then dActiveMinChoke = Math.Max(dActiveMinChoke, dOptionChoke)
-                                If .dLastPrice > 0.0R Then dActiveMaxChoke = Math.Min(dActiveMaxChoke, dOptionChoke)
+                                    ' dActiveMinChoke tracks the widest position distance and
+                                    ' dActiveMaxChoke the narrowest, both starting from the choke
+                                    ' setting.
+                                    dActiveMinChoke = Math.Max(dActiveMinChoke, dOptionChoke)
+                                    dActiveMaxChoke = Math.Min(dActiveMaxChoke, dOptionChoke)
+                                End If
 
                             End If
 

@@ -121,6 +121,11 @@ Partial Public Class ctlCurvePlot
     End Sub
 
     Private Sub CurvePlot(ByVal oGraphics As System.Drawing.Graphics)
+        ' With no samples the method returns before clearing (and before making its pens), so
+        ' nothing is drawn.
+        DetermineScale()
+        If mnMaxX = 0 Then Exit Sub
+
         Dim oPenY2Long As New Pen(System.Drawing.Color.Green)
         Dim oPenY2Short As New Pen(System.Drawing.Color.Red)
         Dim oPenBlack As New Pen(System.Drawing.Color.Black)
@@ -136,19 +141,6 @@ Partial Public Class ctlCurvePlot
 
         nXTop = Me.Height - mnYBottom
         Dim nXRight As Integer = Me.Width - mnXRight
-
-        DetermineScale()
-
-        ' With no samples the method returns before clearing, so nothing is drawn.
-        If mnMaxX = 0 Then
-            oPenY2Long.Dispose()
-            oPenY2Short.Dispose()
-            oPenBlack.Dispose()
-            oBrush.Dispose()
-            oFont.Dispose()
-            oSF.Dispose()
-            Exit Sub
-        End If
 
         ' A zero maximum would make the Y factor in DrawCurve divide by zero.
         If mfMaxY1 = 0.0# Then mfMaxY1 = 100.0!
