@@ -3,7 +3,7 @@ Imports NorraVel
 ''' <summary>
 ''' The host side of CParser.Parse as 048's CIDE.ParseScript hands it in: the procedure
 ''' declarations of CVBAIndicator and CVBASystem, and the delegates that answer from the script
-''' functions of 052 (the signatures below are those of _modIndicators.11.vb, _modPlot.vb and the
+''' functions of 052 (the signatures below are those of _modIndicators.WilliamsAndBreadth.vb, _modPlot.vb and the
 ''' CProperty short names on them). The delegates follow CIDE.GetArgType and
 ''' CIDE.IsOmniLanguageKeyword.
 ''' </summary>
