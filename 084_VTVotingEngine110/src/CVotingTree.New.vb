@@ -1,5 +1,5 @@
 ''' <summary>
-''' The constructors of the strategy tree (CVotingSignals.7.vb holds the rest of the class).
+''' The constructors of the strategy tree (CVotingSignals.FiltersAndTree.vb holds the rest of the class).
 ''' </summary>
 Partial Public Class CVotingTree
 
