@@ -1,4 +1,0 @@
-Partial Class frmSectorSelector
-    Inherits VelnoMex.frmThrottleBase
-
-End Class
