@@ -71,7 +71,7 @@ Partial Public Class frmSectorSelector
     End Sub
 
     ''' <summary>
-    ''' As the handlers of sectors 1 to 4 (frmSectorSelector.2): the "Symbol" method (index 2) names
+    ''' As the handlers of sectors 1 to 4 (frmSectorSelector.EventsAndClipboard): the "Symbol" method (index 2) names
     ''' the selections symbols, the others groups.
     ''' </summary>
     Private Sub cmdGroupN_Method_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tabControl.SelectedIndexChanged, cmdGroup5_Method.SelectedIndexChanged, cmdGroup6_Method.SelectedIndexChanged, cmdGroup7_Method.SelectedIndexChanged, cmdGroup8_Method.SelectedIndexChanged, cmdGroup9_Method.SelectedIndexChanged, cmdGroup10_Method.SelectedIndexChanged

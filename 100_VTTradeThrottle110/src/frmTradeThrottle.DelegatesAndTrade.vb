@@ -23,7 +23,7 @@ Partial Public Class frmTradeThrottle
 #End Region
 
 #Region "Member Variables"
-    ' The hotkeys' slider positions, stepped in fiftieths of the slider's range (frmTradeThrottle.3 KeyDown).
+    ' The hotkeys' slider positions, stepped in fiftieths of the slider's range (frmTradeThrottle.ButtonsAndHotkeys KeyDown).
     Private mfCurrentSliderLS As Single
     Private mfCurrentSliderTotal As Single
     Private mfCurrentSliderChoke As Single
