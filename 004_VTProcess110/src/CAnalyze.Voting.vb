@@ -364,7 +364,6 @@ Partial Public Class CAnalyze
 
 
                     'MOD START MAR 30, 2007_________________________________________________
-                    'fix for bug 00001521
 
                     If nSigIndex >= 0 AndAlso anRec(nResult - 1) >= nSigRec Then
                         ' Reached only when a signal index exists and the last signal record is at
@@ -529,7 +528,6 @@ Partial Public Class CAnalyze
                                 End If
 
                                 'MOD START MAR 30, 2007_________________________________________________
-                                'fix for bug 00001521
 
                                 If nSigIndex >= 0 AndAlso anRec(nResult - 1) >= nSigRec Then
                                     ' Same signal selection as in UpdateGeometrySignal, applied to

@@ -759,7 +759,6 @@ Friend Class ctlHistOrders
 
         Finally
 
-            ' 8/20/04 Bug 123
             ' Reset the scroll position to stay in the same place after the removeorder/AddOrder
             If mnVScrollValue >= Me.moVScrollBar.Minimum AndAlso mnVScrollValue <= Me.moVScrollBar.Maximum Then
                 Me.moVScrollBar.Value = mnVScrollValue
@@ -804,7 +803,6 @@ Friend Class ctlHistOrders
 
             Finally
 
-                ' 8/20/04 Bug 123
                 ' Reset the scroll position to stay in the same place after the removeorder/AddOrder
                 If mnVScrollValue >= Me.moVScrollBar.Minimum AndAlso mnVScrollValue <= Me.moVScrollBar.Maximum Then
                     Me.moVScrollBar.Value = mnVScrollValue
@@ -837,7 +835,6 @@ Friend Class ctlHistOrders
                 Loop
             Finally
 
-                ' 8/20/04 Bug 123
                 ' Reset the scroll position to stay in the same place after the removeorder/AddOrder
                 If mnVScrollValue >= Me.moVScrollBar.Minimum AndAlso mnVScrollValue <= Me.moVScrollBar.Maximum Then
                     Me.moVScrollBar.Value = mnVScrollValue
@@ -855,7 +852,6 @@ Friend Class ctlHistOrders
                 Loop
             Finally
 
-                ' 8/20/04 Bug 123
                 ' Reset the scroll position to stay in the same place after the removeorder/AddOrder
                 If mnVScrollValue >= Me.moVScrollBar.Minimum AndAlso mnVScrollValue <= Me.moVScrollBar.Maximum Then
                     Me.moVScrollBar.Value = mnVScrollValue

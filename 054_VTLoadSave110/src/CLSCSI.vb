@@ -571,7 +571,7 @@ Public Class CLSCSI
                 Else
                     ' Check for the Type. Make sure it is a directory
                     If (SafeGetAttr(sPath) And FileAttribute.Directory) <> FileAttribute.Directory Then
-                        ' Bug 1845 User may just click on the result when displaying the program information when on path selection. In which case
+                        ' User may just click on the result when displaying the program information when on path selection. In which case
                         ' we end up checking the msinfo32.nfo's attributes and the check fails.
                         Exit Function
                     End If

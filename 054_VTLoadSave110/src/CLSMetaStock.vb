@@ -954,7 +954,6 @@ Public Class CLSMetaStock
             Return -1
         End If
 
-        ' Bug# 130 (1/9/01):
         ' Hmm, if the caller wants no records saved, well, what should happen?  Let's see...
         ' if (bAppend) then the caller wants to add no additional records to the file - 
         ' in other words, the caller just wants to create the file and possibly symbol
@@ -1086,7 +1085,6 @@ Public Class CLSMetaStock
     End Sub
     Private Sub INSLoadSave_DeleteAllData(ByVal nProfileMode As enuProfileMode) Implements ZenveLor.INSLoadSave.DeleteAllData
 
-        ' Bug# 131 (1/9/01):
         ' We leave the DeleteAllData function blank--again, this should not have the
         ' effect of causing the loading to be cancelled when it has not completed, possibly
         ' without the user knowing it.  Note that the previous version deleted all the
@@ -1685,7 +1683,6 @@ Public Class CLSMetaStock
             For n = 0 To m - 1
                 ' Return what we could if there is a problem
                 ' reading the file
-                ' Bug# 634
                 If (oReader.BaseStream.Position >= oReader.BaseStream.Length) Then
                     Exit For
                 End If
@@ -1859,7 +1856,6 @@ Public Class CLSMetaStock
             For n = 0 To m - 1
                 ' Return what we could if there is a problem
                 ' reading the file
-                ' Bug# 634
                 If (oReader.BaseStream.Position >= oReader.BaseStream.Length) Then
                     Exit For
                 End If
@@ -2028,7 +2024,6 @@ Public Class CLSMetaStock
             For n = 0 To m - 1
                 ' Return what we could if there is a problem
                 ' reading the file
-                ' Bug# 634
                 If (oReader.BaseStream.Position >= oReader.BaseStream.Length) Then
                     Exit For
                 End If
@@ -2036,13 +2031,11 @@ Public Class CLSMetaStock
                 tRecord.ReadData(oReader)
                 adDate(n) = ConvertMSDate2VBDate(tRecord.abDate)
 
-                ' BUG#739
                 afHigh(n) = ConvertMSBin2Float(tRecord.abHigh(0))
                 afLow(n) = ConvertMSBin2Float(tRecord.abLow(0))
                 afClose(n) = ConvertMSBin2Float(tRecord.abClose(0))
                 afVolume(n) = ConvertMSBin2Float(tRecord.abVolume(0))
 
-                ' BUG#739
                 ' MS file has no open price, so the open is set to the close
                 afOpen(n) = afClose(n)
             Next n
@@ -2198,7 +2191,7 @@ Public Class CLSMetaStock
 
         CreateSymbol = -1
 
-        ' Bug 717 fix: To preserve space, first try to create as "short" a symbol as possible.
+        ' To preserve space, first try to create as "short" a symbol as possible.
         If mtHeader.nNumSymbols < MS_MAXFILES Then
             ' Initialize bLegitFileNum.
             ReDim bLegitFileNum(MS_MAXFILES)
@@ -3382,7 +3375,7 @@ Public Class CLSMetaStock
         Dim sngAdjRatio As Single
         Dim oTempBool As Boolean
 
-        ' BUG 940: Ensure a record exists to compare split too.
+        ' Ensure a record exists to compare split too.
         If lStartOfAdjc > 0 And lStartOfAdjc < (lRec - 1) Then
             oReader.BaseStream.Position = 0
 
@@ -3415,7 +3408,7 @@ Public Class CLSMetaStock
             End Select
 
 
-            ' BUG 2102: Check for unreasonable split ratios.
+            ' Check for unreasonable split ratios.
             ' They can be large (a lot of shares invovled) or small
             ' (spinoff of a subsidiary).  However, if an improbable condition
             ' arises, then don't allow the number of shares to exceed the
@@ -3426,7 +3419,7 @@ Public Class CLSMetaStock
                 Return False
             End If
 
-            ' BUG 2209: Small rounding errors in numbers of shares can occur.
+            ' Small rounding errors in numbers of shares can occur.
             ' This is especially true for reverse splits involving fractional
             ' numbers such as (2.13467850961538:1).   Therefore, when comparing
             ' closes, steer a safer path.   If the closes are unadjusted due to
@@ -3438,7 +3431,7 @@ Public Class CLSMetaStock
                     bResult = True
                 End If
             Else
-                ' BUG 940: If we can't compare today's close
+                ' If we can't compare today's close
                 ' to the next opening price, this means we've reached
                 ' the end of the file, and therefore all appropriate
                 ' splits have occurred.
@@ -3505,7 +3498,7 @@ Public Class CLSMetaStock
                     lTotalNumRec = tDataHeader5.nNumRec - 1
             End Select
 
-            ' BUG 3008: The purpose of this change is to adjust for
+            ' The purpose of this change is to adjust for
             ' the possibility that the other procedure most recently
             ' adjusted for splits.
             ' NOTE: The purpose of the boolean comparison for assessing
@@ -3642,7 +3635,7 @@ Public Class CLSMetaStock
 
             ' Do nothing if no symbol exists - by design.
             If nIndex = -1 Then
-                ' Bug#1326 Symbol not added by putrec() in MW2.bas and EM2.bas
+                ' Symbol not added by putrec() in MW2.bas and EM2.bas
                 Exit Sub
             End If
 
@@ -4181,7 +4174,7 @@ Public Class CLSMetaStock
             If nIndex = -1 Then
                 nIndex = FindSymbol(sSymbol, bXMaster)
 
-                ' Bug# 229 - File not found case
+                ' File not found case
                 If nIndex < 0 Then
                     RecordsCount = -1
                     Exit Function
@@ -4218,7 +4211,7 @@ Public Class CLSMetaStock
 
             oReader.Close()
 
-            ' Bug# 229 - negative recs
+            ' Negative recs
             Return TIIf(nTotaleRecs < 0, 0, nTotaleRecs) ' If the symbol is not in the file, the return value is going to be 0
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -4297,7 +4290,7 @@ Public Class CLSMetaStock
             SwitchToPath(sPath)
             nIndex = FindSymbol(sSymbol, bXMaster)
 
-            ' Bug #218 - no symbol case
+            ' No symbol case
             If (nIndex = -1) Then
                 DataFileExits = False
                 Exit Function

@@ -888,7 +888,7 @@ Partial Public Class CBlockFilter
             Dim sPath As String
             Dim sSelMemberUniqueID As String
 
-            'Bug 1997, let's not make changes to member, but temp variables
+            'Let's not make changes to member, but temp variables
             'that are basically identical.
             If asStrategy Is Nothing Then
                 sSelMemberStrategy = sBaseStrategy
@@ -1273,7 +1273,6 @@ Partial Public Class CBlockFilter
         Dim sFilterName As String
         Dim tFilterInfo As TypeFilterInfo
         Try
-            'VT Bug 2174
             'Check if the deleted script is from filters, if yes, call compile().
             sFilterName = Nothing
 
@@ -1311,7 +1310,6 @@ Partial Public Class CBlockFilter
         Dim sFilterName As String
         Dim tFilterInfo As TypeFilterInfo
         Try
-            'VT Bug 2174
             'Check if the changed script is used by filters, if yes, call compile().
             sFilterName = Nothing
 
@@ -1704,7 +1702,6 @@ Partial Public Class CBlockFilter
         If Not oHigherTimeframe.TimeBased Then Return False
 
         With oDP
-            'Bug 2316
             'When addressing higher timeframe, lDP in TradeStation includes the last bar of current timeframe
             'For some reason, we're calculating our higher timeframe bar one bar early.
             'Will modify the GetAlignedData method to **NOT** consider the last bar when constructing a higher timeframe bar.
@@ -1744,7 +1741,7 @@ Partial Public Class CBlockFilter
         'If there is an override id to dynamic confirmation object, use that
         nOffsetAligned = CDP.CalcAlignedDateOffset(oDP, dAlignToDate, oAlignPeriod, True, nOffsetDynamic, sIdDynamic)
 
-        'Bug 1986. If the aligned signals have already been created, just exit.
+        'If the aligned signals have already been created, just exit.
         If CType(oSignals, CVotingSignals).ContainsAlignedSignals(oAlignPeriod.Periodicity, oAlignPeriod.Compression, nOffsetDynamic) Then
             Exit Sub
         End If
@@ -1885,7 +1882,7 @@ Partial Public Class CBlockFilter
         oSignals.ClearFilters(oPeriodVote.Periodicity, oPeriodVote.Compression)
         If oDPVote.NumRec = 0 Then Exit Sub
 
-        'Bug 1960, if there's no bar, no need to run filters and convert signals.
+        'If there's no bar, no need to run filters and convert signals.
         If nNumRecVote = 0 Then Exit Sub
 
         'Get the higher timeframe reference. there are three cases here:
@@ -1996,14 +1993,12 @@ Partial Public Class CBlockFilter
                             Exit Sub
                         End If
 
-                        'VT Bug 2167
                         'Comparison was done against StrLongName(not in INI), not Filter Name
                         If oResults.Contains(oFilterInfo.sName) Then
                             afParams = CType(oResults(oFilterInfo.sName), Single())
                         Else : afParams = Nothing
                         End If
 
-                        'Bug 2501
                         If bOptimize Or bForceFullOptimization Or afParams Is Nothing Then
                             ' With an empty optimization interval, no search runs, the
                             ' defaults are used, and nothing is added to oParams for this
@@ -2081,7 +2076,7 @@ Partial Public Class CBlockFilter
             'Also if we must convert this signal, make sure we convert the optimized DP that the signals
             'are referencing and NOT the original/input DP, if they are different.  Otherwise your higher timeframe DP's
             'referenced by the voting and filter signals will be different.
-            'VT Bug 1970, plot of the higher timeframe bars are not aligned with the low timeframe bars.
+            'Plot of the higher timeframe bars are not aligned with the low timeframe bars.
             If bConvertSignal Then
                 ' The fifth argument is True for every higher-timeframe method except
                 ' pre-calculation, the same rule ConvertFilterRecord uses.
@@ -2170,8 +2165,8 @@ Partial Public Class CBlockFilter
                     End If
                 End If
             Else
-                'Bug 1159 - When filtering low timeframe had already create tracks
-                'Bug 1221 - Need check whether this system has traded.
+                'When filtering low timeframe had already create tracks
+                'Need check whether this system has traded.
                 nNumSig = oSignals.ChildSignals(nSig).NumTracks(oPeriod.Periodicity, oPeriod.Compression)
                 For nTrack = 0 To nNumSig - 1
                     nPosSig = oSignals.ChildSignals(nSig).TrackSignalsRange(oPeriod.Periodicity, oPeriod.Compression, nTrack, nStartRecVote, nNumRecVote, sSysId, bInstantaneous, bTrail, nPeriodicity, nCompression, anSig, nStopPoint)
@@ -2214,15 +2209,14 @@ Partial Public Class CBlockFilter
         For nSig = 0 To oSignals.NumChildSignals - 1
             If oSignals.ChildSignals(nSig).HasVote Then
                 If oSignals.ChildSignals(nSig).VotedSignalsRange(oPeriod.Periodicity, oPeriod.Compression, nStartRecVote, nNumRecVote, anSig, Nothing, Nothing) > 0 Then
-                    'Bug 1359
                     If ApplyFilterDynamic(CType(oSignals, CVotingSignals), anSig, oDPVote, oHigherTimeframe, nStartRecVote, nNumRecVote) Then
                         oSignals.SetVoteLineRange(oPeriod.Periodicity, oPeriod.Compression, nStartRecVote, nNumRecVote, anSig, Nothing, Nothing)
                         bFilterOK = True
                     End If
                 End If
             Else
-                'Bug 1159 - When filtering low timeframe had already create tracks
-                'Bug 1221 - Need check whether this system has traded.
+                'When filtering low timeframe had already create tracks
+                'Need check whether this system has traded.
                 nNumSig = oSignals.ChildSignals(nSig).NumTracks(oPeriod.Periodicity, oPeriod.Compression)
                 For nTrack = 0 To nNumSig - 1
                     nPosSig = oSignals.ChildSignals(nSig).TrackSignalsRange(oPeriod.Periodicity, oPeriod.Compression, nTrack, nStartRecVote, nNumRecVote, sSysId, bInstantaneous, bTrail, nPeriodicity, nCompression, anSig, nStopPoint)
@@ -3419,9 +3413,9 @@ ErrTrap:
                     sOperand = FormOperand(CStr(oRows(nCn).Item("Indicator")), sIndiName)
                 End If
                 sCn = " " & CStr(oRows(nCn).Item("Operator")) & " "
-                nBars = CInt(oRows(nCn).Item("NumBarsAgo")) 'VT BUG 1220
-                'Bug 2073 code fix. "Close Price Float 0" should not have 0 appended to it.
-                'Bug 1955 code fix to distinguish where 0 is a float vs legitamately a zero bars ago for a Price.
+                nBars = CInt(oRows(nCn).Item("NumBarsAgo"))
+                '"Close Price Float 0" should not have 0 appended to it.
+                'Distinguish where 0 is a float vs legitamately a zero bars ago for a Price.
                 If StrComp(CStr(oRows(nCn).Item("Value")), "Float", CompareMethod.Text) = 0 OrElse StrComp(CStr(oRows(nCn).Item("Value")), "0", CompareMethod.Text) = 0 Then
                     sValue = CStr(CType(oRows(nCn).Item("ValueFloat"), Single))
                 Else
@@ -3577,7 +3571,7 @@ ErrTrap:
                     tNewInfo = New TypeFilterInfo(sNewName)
 
                     TypeFilterInfo.CopyFilter(tOldInfo, tNewInfo, False)
-                    'Bug 2646, script path should be updated when renaming a filter
+                    'Script path should be updated when renaming a filter
                     If Not tNewInfo.sLongPath Is Nothing AndAlso tNewInfo.sLongPath.Length <> 0 Then
                         ' Example: renaming RSI to RSI2 turns ..._B1_RSI_Long into
                         ' ..._B1_RSI2_Long. Only text bounded by underscores is replaced.
@@ -3664,7 +3658,7 @@ ErrTrap:
             sScript = "Return " & sScript
         End If
 
-        'Bug 2779, Run duplicated VBA codes into parameters define
+        'Run duplicated VBA codes into parameters define
         sScript = sParamsCode & sScript
 
         Dim sPath As String = CIDE.SaveScript(nType, sStrategy, sFullName, sScript, bOverWrite)

@@ -356,7 +356,6 @@ Public Class CTesting
          ' The block read back from the stream must have Dirty set again.
          oStrat = CType(oBinary.Deserialize(ms), CStrategyBlockBase)
          ms.Close()
-         ' Bug 381
          If Not oStrat.Dirty Then
             lNumFailed += 1
             Err.Raise(STRAT_PROGID, "TestBasicStrategyCalls: " & oStrat.GetType.ToString, "LoadSettings does not reset the Dirty flag")
@@ -2886,7 +2885,6 @@ Public Class CTesting
                      CType(oDP, CDP).Initialize("DELL", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, 0, oDP.Period, CType(oDP, CDP).TradePeriodPC, CType(oDP, CDP).GetDPMgr(), Nothing, Nothing, True)
 
                      ' Change all prices in the future
-                     'Bug 1261
                      oDP.OptionData = modUtilityMain.goOptionsDataManager.LoadOptionable(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
                      ' The bug was found by moving past 200 days because nobody tests past that far in
@@ -3106,7 +3104,6 @@ Public Class CTesting
                                        oTypeExitInfo.nExitBar = nJunkBuySell
                                        oStop.CalculateExit(nLongShort <> 0, oDP, goIndiLib, nRecEntry, oDP.Close(nRecEntry), False, anZigZag, anZigZag, aoPos, oTypeExitInfo)
 
-                                       'Bug 1227 and 4362
                                        If nStopVal1 > 0 Then
                                           If oTypeExitInfo.fCurrentLossLevel = 0 And oTypeExitInfo.fCurrentProfitLevel = 0 And Not nStopVal2 = oPlottable.ParameterValue(n) Then ' Stop never became active
                                              bError = True
@@ -3296,7 +3293,6 @@ Public Class CTesting
          For i = 0 To GetNumPositionTests(True) - 1
             lNumTests += 1
 
-            'Bug 5708
             dMargin = CTradeStats.Margin(GetPositions(i, oDP, oDP.NumRec - 100, oDP.Close(oDP.NumRec - 100), False), 1)
             If dMargin <= 0 Then
                lNumFailed += 1

@@ -304,7 +304,7 @@ Public Class ctlBlockStopsExits
         Dim sFieldName As String
         Dim sNativeExceptionInfo As String = String.Empty
 
-        'SCR 785 - all enable changes come through the "add" method
+        'All enable changes come through the "add" method
         Try
 
             sFieldName = e.Column.DataColumn.DataField
@@ -348,7 +348,6 @@ Public Class ctlBlockStopsExits
         Dim oStop As ZenveLor.CStopBase
         Dim sNativeExceptionInfo As String = String.Empty
 
-        'SCR 785
         Try
 
             sDataFieldName = e.Column.DataColumn.DataField
@@ -527,7 +526,6 @@ Public Class ctlBlockStopsExits
                 VelnoMex.CGrid.DisableColumn(tdbParameters, "Increment")
             End If
 
-            'SCR 785
             If Not mdelAddParam Is Nothing Then
                 tdbStops.Cursor = Cursors.Hand
                 tdbParameters.Cursor = Cursors.Hand
@@ -763,7 +761,6 @@ Public Class ctlBlockStopsExits
             picStop.Visible = False
         End If
 
-        ' SCR 785
         cmdDefaultExitParam.Enabled = (tdbStops.SelectedRows.Count = 1) And (mdelAddParam Is Nothing)
         cmbUnits.Enabled = (tdbStops.SelectedRows.Count = 1) And (mdelAddParam Is Nothing)
 

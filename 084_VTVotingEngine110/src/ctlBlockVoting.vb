@@ -26,7 +26,7 @@ Friend Class ctlBlockVoting
     ''' the other. Otherwise it keeps the wording from the last run.
     ''' </summary>
     Protected Overrides Sub TranslateForm()
-        'Task #205961 Voting Engine Lite label modification
+        'Voting Engine Lite label modification
         fraVotingTolerance.Text = TL("Voting Tolerance")
         fraFilter.Text = TL("Voting Method")
         fraConflictResolution.Text = TL("Conflict Resolution")
@@ -60,9 +60,8 @@ Friend Class ctlBlockVoting
             optAtLeast.Text = TL("A&t least")
             lblAtLeast.Text = TL("% of all signals below the Signal Line must fire Long (or Short) in the direction of the signal")
         End If
-        'End Task #205961
 
-        'Task #211607 - Adding Tooltips
+        'Adding Tooltips
         If mbStrategyVoting Then
             ToolTip1.SetToolTip(optBestAdvisorRating, TL("Select signals based on the best advisor rating."))
             ToolTip1.SetToolTip(optBestRank, TL("Select signals based on the best strategy."))
@@ -88,7 +87,6 @@ Friend Class ctlBlockVoting
             ToolTip1.SetToolTip(txtFilterPct, TL("Enter the percentage of signals required, to pass to the signal line."))
             ToolTip1.SetToolTip(txtConflictPct, TL("Enter the percentage of signals required, to pass to the signal line."))
         End If
-        'end TASK #211607
     End Sub
 
     ''' <summary>

@@ -598,7 +598,6 @@ Partial Module modDBUpdates
         oTradePlanOrder.SubmittedPrice = oBin.ReadDouble
         oTradePlanOrder.ExecutedPrice = oBin.ReadDouble
 
-        'Bug #9473
         If StrComp(oTradePlanOrder.OrderRoute, "Dalriza", CompareMethod.Text) = 0 Then oTradePlanOrder.OrderRoute = "Default"
 
     End Sub

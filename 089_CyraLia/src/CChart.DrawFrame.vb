@@ -353,7 +353,6 @@ Partial Public Class CChart
 
         End If
 
-        ' Bug 2843
         ' Draw divider line between scale and chart
         yC0 = matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fHeight + matScales(enuChartArea.enuChartAreaDates).tDevScale.fHeight
         ' This divider sits below the dates area and spans the full ZMin width.
@@ -361,7 +360,6 @@ Partial Public Class CChart
                        fX + matScales(enuChartArea.enuChartAreaZMin).tDevScale.fWidth, yC0, _
                        mlColorDivider)
 
-        ' Bug 2843
         'Draw divider line between Big and Small Rulers on Fibonacci
         'always on the right side of the Big Ruler regardless of how many Big Rulers are present
         yC0 = matScales(enuChartArea.enuChartAreaFibST).tDevScale.fOriginX + TIIf(mbScaleAtLeft, matScales(enuChartArea.enuChartAreaFibST).tDevScale.fWidth, 0F)
@@ -382,16 +380,15 @@ Partial Public Class CChart
                        yV0, yC0, fY + fHeight, mlColorDivider)
         End If
 
-        ' Bug 3472 (Bug 2843 also)
         yC0 = matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice).tDevScale.fHeight
         yC1 = matScales(enuChartArea.enuChartAreaPrice).tDevScale.fOriginY
 
 
-        'Draw right hand divider. Bug 3472
+        'Draw right hand divider.
         'Occasionally there are Fib time lines (RF fan) at the far right
         'of the screen which are too visible in the absence of a divider
 
-        '  Had to change the scale margin from 5% to 5 pixels. See Bug: 3410 
+        '  Had to change the scale margin from 5% to 5 pixels.
         If mfRightMargin > 5 * mfOnePixelSizeX Then
             ' A right margin wider than 5 pixels puts a divider at the price area's right edge.
             ' Otherwise it goes at the first enabled term, checked short, intermediate, then long.

@@ -175,7 +175,7 @@ Partial Public Class CChart
         'created first the primary picture during load then this mehtod is started when the graphs are loaded
         moPicture.DrawBuffer(mlGraphBuffer)   '//draw the graphbuffer into the masterbuffer (which is on screen)
         'just in case one of these buffers has changes not drawen into the view
-        goBrokerManager.DrawBuffers(msChartID)        'ReDraw all remaining graphs (Must be called after NotifyGraphDeleted) vbTT #3962
+        goBrokerManager.DrawBuffers(msChartID)        'ReDraw all remaining graphs (Must be called after NotifyGraphDeleted)
         moPicture.Refresh()
       End If
     End If

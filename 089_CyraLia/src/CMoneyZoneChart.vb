@@ -990,10 +990,9 @@ Friend Class CMoneyZoneChart
         'Get the width of the string
         fWidth = moPicture.TextWidth(sPrice)
         If bDraw Then
-            'Look at BUG #1748
             fPixelOffsetX = PixelOffsetX(enuChartArea.enuChartAreaScale0 + nBuffer, mfOnePixelSizeX, 0)
             'Get the offset for the last date (so the full x tick is visible)
-            'Look at BUG #1748 - Don't change the pos (item label)
+            'Don't change the pos (item label)
             fMinOffsetY = PixelOffsetY(enuChartArea.enuChartAreaScale0 + nBuffer, -fFontHeight / 2&, fPrice)
             ' nPixels is an Integer, so half the font height is rounded to whole pixels before
             ' the label band is measured.
@@ -1002,7 +1001,7 @@ Friend Class CMoneyZoneChart
             ' The label background runs from one pixel inside the left edge to one pixel
             ' inside the right edge of the scale column, centred vertically on the price.
             moPicture.Line(enuDrawStyle.enuDSFillOpaque, fPixelOffsetX, fPrice + fMinOffsetY, 1 - fPixelOffsetX, fPrice + fMaxOffsetY, ReverseColor(moColorLabelBackground.ToArgb()))
-            'Look at BUG #1748 - Don't change the pos (item label)
+            'Don't change the pos (item label)
             moPicture.Text(sPrice, 0, fPrice + fMinOffsetY, matScales(enuChartArea.enuChartAreaScale0 + nBuffer).tDevScale.fWidth, Math.Abs(matScales(enuChartArea.enuChartAreaScale0 + nBuffer).tDevScale.fHeight), ReverseColor(moColorLabel.ToArgb()), moFont, nFormat)
         End If
         ' The width is returned even when bDraw is False. CalculateAreas uses that to size the
@@ -1031,7 +1030,7 @@ Friend Class CMoneyZoneChart
         'Normalize the number of pixels.  Since we want to work with whole
         '  pixels - and we can can get partial pixels with using a float,
         '  use an integer, then convert back to dev coordinates.
-        'Bug #1811 - Don't round the pos!
+        'Don't round the pos!
         Dim fDevX As Single
         Dim fDevY As Single
 
@@ -1052,7 +1051,7 @@ Friend Class CMoneyZoneChart
         'Normalize the number of pixels.  Since we want to work with whole
         '  pixels - and we can get partial pixels with using a float,
         '  use an integer, then convert back to dev coordinates,
-        'Bug #1811 - Don't round the pos!),
+        'Don't round the pos!),
         Dim fDevX As Single
         Dim fDevY As Single
         CUtility.ScaleCoordinates(matScales(nArea).tUserScale, matScales(nArea).bLogScale, matScales(nArea).tDevScale, False, 0, fCalculationPoint, fDevX, fDevY)
@@ -1252,7 +1251,7 @@ Friend Class CMoneyZoneChart
             manTPOScale(nPlot) = moPicture.CreateUserDevScaleEx(False, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fOriginX, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fWidth, -matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tUserScale.fOriginX, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tUserScale.fOriginY, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tUserScale.fWidth, matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tUserScale.fHeight)
 
             manTPOScaleScale(nPlot) = moPicture.CreateUserDevScaleEx(False, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tDevScale.fOriginX, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaScale0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tDevScale.fWidth, -matScales(enuChartArea.enuChartAreaScale0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tUserScale.fOriginX, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tUserScale.fOriginY, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tUserScale.fWidth, matScales(enuChartArea.enuChartAreaScale0 + nPlot).tUserScale.fHeight)
-            'Bug #1811 - Implement BarFrame & Volume bar scaling
+            'Implement BarFrame & Volume bar scaling
             manBarScale(nPlot) = moPicture.CreateUserDevScaleEx(False, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tDevScale.fOriginX, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tDevScale.fOriginY + matScales(enuChartArea.enuChartAreaPrice0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tDevScale.fWidth, -matScales(enuChartArea.enuChartAreaBars0 + nPlot).tDevScale.fHeight, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tUserScale.fOriginX, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tUserScale.fOriginY, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tUserScale.fWidth, matScales(enuChartArea.enuChartAreaBars0 + nPlot).tUserScale.fHeight)
 
         Next
@@ -1428,7 +1427,7 @@ Friend Class CMoneyZoneChart
 
 
         'Get the highest and lowest point on the vertical axis.
-        'Bug #1811 - Fix y positions for bars
+        'Fix y positions for bars
         fDevY = matScales(enuChartArea.enuChartAreaBars0 + nPlotID).tUserScale.fOriginY
         fDevYMax = fDevY + matScales(enuChartArea.enuChartAreaBars0 + nPlotID).tUserScale.fHeight
 

@@ -305,7 +305,7 @@ Partial Public Class CBatchDownload
         Dim bUpdated As Boolean
         Dim bRetry As Boolean
 
-        'TT3287 Mass update in progress causes a logoff of the current data feed
+        'Mass update in progress causes a logoff of the current data feed
         If mbInDataUpdated = True Then
             Log("There is already an OmniData update in progress.")
             Return False

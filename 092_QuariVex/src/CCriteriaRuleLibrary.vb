@@ -196,7 +196,6 @@ Public Class CCriteriaRuleLibrary
         ''' <remarks>
         ''' </remarks>
         Public Function UpdateScript(ByVal sRuleName As String, ByVal sDescription As String) As Boolean
-            ' BUG2950, TTP3430
             Const sPROCEDURE_NAME As String = "UpdateScript"
 
             Dim sNativeStack As String = String.Empty

@@ -325,7 +325,7 @@ Imports VelnoMex
             ConvertBarsToArrays(atBars, nBarsLoaded, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)
 
             'some versions of omniscan seem to have some of our history not adjusted properly,
-            'so check them when a request is made (bug 28093)
+            'so check them when a request is made
             'no need to do this if LoadHistory already loaded the data from one history
             If gbOmniScanEntitled AndAlso goOneHistoryFile IsNot Nothing AndAlso goOneHistoryFile.Loaded Then
                 goOneHistoryFile.CheckFixSymbolData(stSymbol, nBarsLoaded, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt)

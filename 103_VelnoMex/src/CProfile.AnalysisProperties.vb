@@ -427,7 +427,7 @@ Partial Public Class CProfile
                     mnProfileMode = enuProfileMode.enuTest
                 Case Else
                     'shouldn't get here!
-                    'Bug 3329 - but it does. This only comes up when the user
+                    'But it does. This only comes up when the user
                     'clicks the Demo buttons, not for any other account type....
                     mnProfileMode = enuProfileMode.enuEOD
             End Select

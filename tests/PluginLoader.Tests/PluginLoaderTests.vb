@@ -6,7 +6,7 @@ Imports VelnoMex
 Imports VTVotingEngine110
 
 ''' <summary>
-''' The plug-ins of the group issues 36 to 40 as the program finds them: 084's loader run as the
+''' The plug-ins named below as the program finds them: 084's loader run as the
 ''' program's start runs it, on Dlls\ and on Plugins\ (copies of the build's out\Plugins); then a
 ''' plug-in of each kind created by the name it is registered under, as the voting engine creates
 ''' it, computing on made daily bars. The values and signal bars are worked out by hand.
