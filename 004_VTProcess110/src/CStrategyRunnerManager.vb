@@ -368,11 +368,11 @@ Public Class CStrategyRunnerManager
         sStack = ""
         Try
             If (goGlobals.EnableServerSignals = False) Then
-                Return CInt(0)
+                Return 0
             End If
 
             ' Returns 0 without touching atStrategies.
-            If (ConnectInternal(True) = False) Then Return CInt(0)
+            If (ConnectInternal(True) = False) Then Return 0
 
             Dim colStrategies As IList(Of StrategyRunner.StrategyInfo)
             colStrategies = moStrategyRunnerAPI.Strategies
@@ -477,7 +477,7 @@ Public Class CStrategyRunnerManager
         sStack = ""
         Try
             If (goGlobals.EnableServerSignals = False) Then
-                Return CInt(0)
+                Return 0
             End If
 
             Dim cachedSignals As CStrategySignals

@@ -22,7 +22,7 @@ Partial Public Class frmAccountSelect
         Try
             Me.DialogResult = DialogResult.Cancel
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), True)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, True)
         End Try
     End Sub
 
@@ -33,7 +33,7 @@ Partial Public Class frmAccountSelect
             ' the caller.
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), True)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, True)
         End Try
     End Sub
 
@@ -44,7 +44,7 @@ Partial Public Class frmAccountSelect
                 Me.DialogResult = DialogResult.OK
             End If
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), True)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, True)
         End Try
     End Sub
 
@@ -69,7 +69,7 @@ Partial Public Class frmAccountSelect
             ' Each listed account needs at least one folio, or index 0 is out of range.
             cmbFolio.SelectedIndex = 0
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), True)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, True)
         End Try
     End Sub
 
@@ -95,7 +95,7 @@ Partial Public Class frmAccountSelect
             cmbAccount.SelectedIndex = 0
 
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, False)
         End Try
     End Sub
 
@@ -105,7 +105,7 @@ Partial Public Class frmAccountSelect
             sAccount = cmbAccount.Text
             sFolio = cmbFolio.Text
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEst)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + CStr(sEst), False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sEst, False)
         End Try
     End Sub
 End Class

@@ -341,7 +341,7 @@ Public Class CDrawAlert
                 ' and disabled use two different regions of mlAlertTexture.
                 fTmpX = Fix(moPCD.XUserToDev(mfX1, mlScale) + 3.0!)
                 fTmpY = Fix(moPCD.YUserToDev(mfY1, mlScale))
-                moPCD.DrawScale = CInt(0)
+                moPCD.DrawScale = 0
                 InitTexture(moPCD, mlAlertTexture)
                 If moSettings.bEnabled Then
                     moPCD.Texture(mlAlertTexture, -1, 1.0! / 64.0!, 1.0! / 64.0!, 33.0! / 64.0!, 33.0! / 64.0!, 0.0!, 0.0!, fTmpX, fTmpY, 16.0!, 16.0!)
@@ -349,7 +349,7 @@ Public Class CDrawAlert
                     moPCD.Texture(mlAlertTexture, -1, 33.0! / 64.0!, 1.0! / 64.0!, 64.0! / 64.0!, 33.0! / 64.0!, 0.0!, 0.0!, fTmpX, fTmpY, 16.0!, 16.0!)
                 End If
             End If
-            moPCD.DrawScale = CInt(0)
+            moPCD.DrawScale = 0
             moPCD.DrawMode = nMode
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -414,7 +414,7 @@ Public Class CDrawAlert
             ' line moves.
             bMag = moPCD.PriceMagnet And (mnSelect = enuSelect.enuSelectPoint1 Or mnSelect = enuSelect.enuSelectPoint2)
             moPCD.PointDevToUser(fX, fY, fTmpX, fTmpY, bMag, mlScale)
-            moPCD.DrawScale = CInt(0)
+            moPCD.DrawScale = 0
             Select Case mnSelect
                 Case enuSelect.enuSelectPoint1 : mfX1 = fTmpX : mfY1 = fTmpY
                 Case enuSelect.enuSelectPoint2 : mfX2 = fTmpX : mfY2 = fTmpY
@@ -627,14 +627,14 @@ Public Class CDrawAlert
         moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
-        moPCD.DrawScale = CInt(0)
+        moPCD.DrawScale = 0
         ' The handles span ±3 px around each endpoint, the same size DoSelection hit-tests.
         moPCD.Line(CShort(enuPCDDrawMode.enuDrawXorPen), fX1 - 3.0!, fY1 - 3.0!, fX1 + 3.0!, fY1 + 3.0!, HighLightColor(moPCD.BackColor))
         moPCD.Line(CShort(enuPCDDrawMode.enuDrawXorPen), fX2 - 3.0!, fY2 - 3.0!, fX2 + 3.0!, fY2 + 3.0!, HighLightColor(moPCD.BackColor))
         moPCD.LineStyle = nStyle
         moPCD.LineWidth = nWidth
         moPCD.DrawMode = nMode
-        moPCD.DrawScale = CInt(0)
+        moPCD.DrawScale = 0
     End Sub
 
     ''' <summary>

@@ -164,7 +164,7 @@ Imports VelnoMex.modGraphUtils
 					GetProperties = moSettings.bShowAcrossTimeframes
 				Case Else
 					' Unknown ids return an Integer 0 rather than Nothing.
-					GetProperties = CInt(0)
+					GetProperties = 0
 			End Select
 
 		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)

@@ -2407,7 +2407,7 @@ Public Class CSignalWithStops
         Dim oWriter As New BinaryWriter(oStream)
         Try
             '-- first 4 bytes are always size in bytes of this Byte array (per design)
-            oWriter.Write(CInt(0))
+            oWriter.Write(0)
 
             '-- write type
             oWriter.Write(CByte(enuGraphType.enuGraphTypeSignal))

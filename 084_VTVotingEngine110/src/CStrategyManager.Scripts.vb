@@ -215,7 +215,7 @@ Partial Public Class CStrategyManager
 
         ' A missing FilterMethod reads as 0. RateSystemsBy is written only when the method is not
         ' enuBestRank.
-        lFilterMethod = oIni.LoadData("General", "FilterMethod", CInt(0))
+        lFilterMethod = oIni.LoadData("General", "FilterMethod", 0)
 
         If lFilterMethod <> CBlockVoting.enuVoteMethod.enuBestRank Then
             oIni.SaveData("General", "RateSystemsBy", 5)

@@ -233,9 +233,9 @@ Partial Module modDBUpdates
         With oTradeCondition
             oWriter.Write(CShort(.ConditionType))
             oWriter.Write(CShort(.VirtualType))
-            oWriter.Write(CInt(0))
+            oWriter.Write(0)
             If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
-                oWriter.Write(CInt(0))
+                oWriter.Write(0)
                 OrderDetailsToBinary2010PR3G(.Orders(0), oWriter)
             End If
             If (.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or .ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso .VirtualType = ITradeCondition.enuVirtualType.enuStop Then
@@ -260,7 +260,7 @@ Partial Module modDBUpdates
         With oTradeCondition
             oWriter.Write(CShort(.ConditionType))
             oWriter.Write(CShort(.VirtualType))
-            oWriter.Write(CInt(0))
+            oWriter.Write(0)
             If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                 oWriter.Write(oTradeCondition.Orders.Count)
                 For Each oOrderItem As ITradePlanOrder In oTradeCondition.Orders
@@ -288,7 +288,7 @@ Partial Module modDBUpdates
     Private Sub TradeConditionToBinary2010PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oWriter.Write(oTradeCondition.Orders.Count)
             For Each oOrderItem As ITradePlanOrder In oTradeCondition.Orders
@@ -317,7 +317,7 @@ Partial Module modDBUpdates
     Private Sub TradeConditionToBinary2010PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         If (oTradeCondition.ConditionType = 2S) Or (oTradeCondition.ConditionType = 3S) Then
             oWriter.Write(oTradeCondition.Orders.Count)
             For Each oOrderItem As ITradePlanOrder In oTradeCondition.Orders
@@ -496,7 +496,7 @@ Partial Module modDBUpdates
         oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -524,7 +524,7 @@ Partial Module modDBUpdates
         oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -553,7 +553,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -582,7 +582,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -611,7 +611,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -640,7 +640,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -669,7 +669,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -699,7 +699,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -739,7 +739,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -779,7 +779,7 @@ Partial Module modDBUpdates
         oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
         oWriter.Write(CSng(oTradePlanOrder.Quantity))
         oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CInt(0))
+        oWriter.Write(0)
         oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
         oWriter.Write(CDbl(0))
         oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
@@ -832,7 +832,7 @@ Partial Module modDBUpdates
             oWriter.Write(CShort(.LimitOffsetUnit))
             oWriter.Write(CShort(0))
             oWriter.Write(CShort(0))
-            oWriter.Write(CInt(0))
+            oWriter.Write(0)
             oWriter.Write(CBool(.TriggerAtTime))
             oWriter.Write(CBool(.AllorNone))
             oWriter.Write(.DateSubmitted.ToOADate)
@@ -877,7 +877,7 @@ Partial Module modDBUpdates
             If .OrderClass = IOrder.enuOrderClass.enuCall OrElse .OrderClass = IOrder.enuOrderClass.enuSpread Then
                 oWriter.Write(CInt(.OptionRoll))
                 oWriter.Write(CInt(.OptionExpiration))
-                oWriter.Write(CInt(0))
+                oWriter.Write(0)
                 If .OrderSubmitted = True Then
                     .OptionContract.ToBinary(oWriter)
                 End If
@@ -919,7 +919,7 @@ Partial Module modDBUpdates
         If oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = ZenveLor.IOrder.enuOrderClass.enuSpread Then
             oWriter.Write(CInt(oTradePlanOrder.OptionRoll))
             oWriter.Write(CInt(oTradePlanOrder.OptionExpiration))
-            oWriter.Write(CInt(0))
+            oWriter.Write(0)
             If oTradePlanOrder.OrderSubmitted = True Then
                 oTradePlanOrder.OptionContract.ToBinary(oWriter)
             End If

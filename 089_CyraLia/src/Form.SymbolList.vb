@@ -219,7 +219,7 @@ CalcFND_InvalidDate:
 
                 ' The outline is changed only after Execute returns, so an update that throws
                 ' leaves the shown name as it was.
-                otlProfile.List(otlProfile.ListIndex) = CStr(sResp)
+                otlProfile.List(otlProfile.ListIndex) = sResp
                 mbDirty = True
 
             End If

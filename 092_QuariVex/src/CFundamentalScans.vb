@@ -225,7 +225,7 @@ Public Class CFundamentalScans
                     matFields(nActualFields).nWidth = GetColumnWidth(oColumn)
 
                     If matFields(nActualFields).IsNumeric Then
-                        matFields(nActualFields).nNumPoints = CInt(ScreenForNull(oFundCrit.Rows(nRow).Item("NumDataPoints"), CInt(0)))
+                        matFields(nActualFields).nNumPoints = CInt(ScreenForNull(oFundCrit.Rows(nRow).Item("NumDataPoints"), 0))
                         If matFields(nActualFields).nNumPoints = 0 Then
                             modPrilaVikStorage.LogMsg("ReadFields", " *{0}: No data points for this field.", matFields(nActualFields).sName)
                         ElseIf matFields(nActualFields).nNumPoints > 0 Then

@@ -496,10 +496,10 @@ Partial Public Class CProfile
                 sFieldName = goGlobals.gdbProfile.TableDefs.Item("FocusList").Fields(i).Name
                 Call CPeriod.DeductPrefix(sFieldName, tp, ts, sProperty)
 
-                If ((CStr(sProperty) <> CStr(sFieldName)) And (tp = nPeriodicity) And (ts = nCompression)) Or _
-                        CStr(sProperty) = CStr(sFieldName) Then
+                If ((sProperty <> sFieldName) And (tp = nPeriodicity) And (ts = nCompression)) Or _
+                        sProperty = sFieldName Then
 
-                    If (CStr(sProperty) = CStr(sFieldName)) Then
+                    If (sProperty = sFieldName) Then
                         If (InStr(sSetupPropertyList, "|" & UCase(sProperty) & "|") <= 0) Then
                             GoTo ContinueNextField
                         End If
