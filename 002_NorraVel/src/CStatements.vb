@@ -841,7 +841,7 @@ Friend Class CStatementLoop
         Get
             Dim oStatements(-1) As CStatementBase
             ' The loop body comes first, followed by everything nested inside it.
-            AddStatements(oStatements, CType(moLoopStatements, CStatementBase))
+            AddStatements(oStatements, moLoopStatements)
             AddStatements(oStatements, moLoopStatements.Statements)
             Return (oStatements)
         End Get

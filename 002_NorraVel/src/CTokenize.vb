@@ -181,9 +181,7 @@ Public Class CTokenize
 
     'Now that we have a good syntax, tokenize
     Dim nParamIndex As Integer
-    Dim oVBA As CStatements
-    oVBA = TokenizeLines(asLines, anStatements, anLineNumbers, 0, asLines.Length - 1, colVars, nParamIndex, oInfo)
-    Return oVBA
+    Return TokenizeLines(asLines, anStatements, anLineNumbers, 0, asLines.Length - 1, colVars, nParamIndex, oInfo)
 
   End Function
 
