@@ -118,9 +118,7 @@ Partial Public Class CAnalyze
 
   Private Function EqualStatsFL(ByRef tStats1 As TSTATS, ByRef tStats2 As TSTATS) As Boolean
 
-    Dim bResult As Boolean = False
-
-    Return bResult
+    Return False
 
   End Function
 

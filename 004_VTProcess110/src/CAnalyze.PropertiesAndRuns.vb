@@ -411,7 +411,7 @@ Partial Public Class CAnalyze
                 ' These two statements uninitialize the Symbol object to avoid symbol conflicts in subsequent functions
                 moSymbol.Initialize(msSymbol, msCountry, msExchange, mnSymbolType, "CAnalyze.RunAnalysisAsNeeded")
                 RunSignalsPC(oPeriod, tSettings, False, False, False)
-                moSymbol.Initialize("", "", "", -1, "CAnalyze.RunAnalysisAsNeeded")
+                moSymbol.Initialize("", "", "", enuSymbolType.enuSymbolTypeInvalid, "CAnalyze.RunAnalysisAsNeeded")
             End If
             If goGlobals.SetupColumnPresent Then
                 ' Setup and dynamic trend columns are recalculated for every period record, not

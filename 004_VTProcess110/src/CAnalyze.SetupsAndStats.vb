@@ -270,9 +270,7 @@ Partial Public Class CAnalyze
             nRec = oDP.NumRec - 1
         End If
 
-        Dim bRetVal As Boolean
-        bRetVal = oColumn.GetColor(oDP, nRec, nRuleTriggered, nColorIndex)
-        Return bRetVal
+        Return oColumn.GetColor(oDP, nRec, nRuleTriggered, nColorIndex)
 
     End Function
 

@@ -594,7 +594,7 @@ Partial Public Class CAnalyze
 		End If
 		
 		sSymbolEx = oDP.Symbol
-		lpIndicatorCallback.SetSymbol(sSettingsName, "", "", -1)
+		lpIndicatorCallback.SetSymbol(sSettingsName, "", "", enuSymbolType.enuSymbolTypeInvalid)
 		
 		If goGlobals.Mode = enuMode.AUTO_MODE Then
 			'FINDING THE INDICATOR IN THE CACHE IS EXPENSIVE. TEST SHOWS CYCLE REDUCTION OF FROM 2.21 TO 0.73 MS

@@ -137,11 +137,7 @@ Public Class CDPMgr
     End Function
 
     Private Function IOTDPMgr_ResolveSymbol(ByRef tSymbolToResolve As ZenveLor.tSymbol, ByRef tRefSymbol As ZenveLor.tSymbol, ByRef tSymbolResolved As ZenveLor.tSymbol) As Boolean Implements ZenveLor.IOTDPMgr.ResolveSymbol
-        Dim bSymbolResolved As Boolean
-
-        bSymbolResolved = goOTProcessCallback.ResolveSymbolEx(tSymbolToResolve.sSymbol, tSymbolToResolve.sCountry, tSymbolToResolve.sExchange, tSymbolToResolve.nSymbolType, tRefSymbol, tSymbolResolved)
-
-        Return bSymbolResolved
+        Return goOTProcessCallback.ResolveSymbolEx(tSymbolToResolve.sSymbol, tSymbolToResolve.sCountry, tSymbolToResolve.sExchange, tSymbolToResolve.nSymbolType, tRefSymbol, tSymbolResolved)
     End Function
 
     Private Function IOTDPMgr_GetFundamentalsSingle(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As ZenveLor.enuSymbolType, ByVal nFundamental As ZenveLor.enuFundamentalHistoricalField, ByVal adDates() As Date, ByVal nNumRec As Integer) As Single() Implements ZenveLor.IOTDPMgr.GetFundamentalsSingle

@@ -244,7 +244,6 @@ Public Class CProcessUtils
 
     Public Shared Function GetMarketDateTP(ByVal oTP As INSTradePeriodPC) As Date
         Dim sNativeErrString As String = String.Empty
-        Dim dTimeStamp As Date
         Dim nBaseCompression As Int16
         Dim nBasePeriodicity As enuPeriodicity
 
@@ -257,9 +256,7 @@ Public Class CProcessUtils
             ' only and the caller keeps its own object.
             FixTradePeriod(oTP, nBasePeriodicity, nBaseCompression)
 
-            dTimeStamp = oTP.MakeTradeDate(goGlobals.OT_Now)
-
-            Return dTimeStamp
+            Return oTP.MakeTradeDate(goGlobals.OT_Now)
         Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrString, False)
         End Try

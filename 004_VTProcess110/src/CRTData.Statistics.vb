@@ -147,9 +147,9 @@ IsBarStatistic: ' incase we find out the datafeed is intraday down in the date f
                 Case YFieldPrevClose
                     sTemp = IIf(bShort, TL("P: "), TL("Prev: ")) & FormatPrice(mfFieldPrevClose) '16
                 Case YFieldVolume
-                    sTemp = IIf(bShort, TL("V: "), TL("Volume: ")) & FormatVolume(CDbl(mfFieldVolume)) '128
+                    sTemp = IIf(bShort, TL("V: "), TL("Volume: ")) & FormatVolume(mfFieldVolume) '128
                 Case YFieldOpenInt
-                    sTemp = IIf(bShort, TL("OI: "), TL("OpenInt: ")) & FormatVolume(CDbl(mfFieldOpenInt)) '256
+                    sTemp = IIf(bShort, TL("OI: "), TL("OpenInt: ")) & FormatVolume(mfFieldOpenInt) '256
                 Case YFieldNet
                     sTemp = IIf(bShort, TL("N: "), TL("Net: ")) & FormatPrice(mfFieldNet) '131072
                 Case YFieldNetPct

@@ -401,7 +401,7 @@ Public Class CStrategyRunnerManager
                 iUsedIndex += 1
             Next
 
-            Return CInt(colStrategies.Count)
+            Return colStrategies.Count
 
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)

@@ -1585,7 +1585,7 @@ Partial Public Class CSymbol
         '     sGlobalCurrency is ususally US.
 
         ' Establish fields from the commodities file.
-        mdMargin = ScreenForNull(rsCommodities.Fields("Margin").Value, 0) 'ttp4771 Change default to zero from 2000000
+        mdMargin = ScreenForNull(rsCommodities.Fields("Margin").Value, 0) 'Change default to zero from 2000000
         mfTypicalPrice = ScreenForNull(rsCommodities.Fields("Typical").Value, 0)
         mdPip = ScreenForNull(rsCommodities.Fields("Pip").Value, 0)
         mdLotSize = ScreenForNull(rsCommodities.Fields("LotSize").Value, 0)
@@ -1597,7 +1597,7 @@ Partial Public Class CSymbol
         ' lot size becomes 1000.
         If mdTickSize = 0 Then mdTickSize = mdPip
         If mdLeverage <= 0 Then
-            mdLeverage = 100 ' CMODS TTP 2928 
+            mdLeverage = 100
         End If
         If mdLotSize = 0 Then
             mdLotSize = 1000
@@ -1605,21 +1605,21 @@ Partial Public Class CSymbol
         ' Set the defaults.
         mdPriceFactor = 1
         mdCurrencyRate = 1
-        mnCurrencyIndicator = 2
+        mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyCounter
 
-        ' CMODS TTP 2928: Need to determine and set the currency rate. It will be some combination of commodity
+        ' Need to determine and set the currency rate. It will be some combination of commodity
         ' prefix in use, what's within the global currency market, and what's within the global currency market used
         ' at global currency time of the day. Just ask RTTraderMGR for everything!
-        ' See TTP 3572. Remove the TRADE variable and the three-part approach, SetCurrencyRate's job is to return an
+        ' Remove the TRADE variable and the three-part approach, SetCurrencyRate's job is to return an
         ' overall value, it doesn't need to know the daily pricing. Keep the global currency indicator bit.
         ' Most valid currency pairs will have an exchange rate against the global currency and, at least as of 9/2007,
         ' enuGlobalCurrencyMarketQueryType.gcmRealtime and enuGlobalCurrencyMarketQueryType.gcmDaily will return the same
         ' values; that will change when live global currencies are available.
         Dim bCloseFutures As Boolean
-        Dim nBogus5 As enuSymbolType
+        Dim nSymbolType As enuSymbolType
         Dim oRTData As CRTData
         Dim sBogus As String
-        Dim sBogus1 As String
+        Dim sCountry As String
 
         Dim sLookupSym As String
         sLookupSym = sCommodity
@@ -1636,14 +1636,14 @@ Partial Public Class CSymbol
             Exit Sub
         End If
 
-        Dim sBogus2 As String
-        Dim sBogus3 As String
-        Dim sBogus4 As String
+        Dim sExchange As String
+        Dim sGroup As String
+        Dim sName As String
 
         If StrComp(Mid(sLookupSym, 1, 3), sGlobalCurrency, CompareMethod.Text) = 0 Then
             ' With the global currency as the base, such as USDJPY, the pair's own Futures close
             ' is the rate, rounded to six places. A zero close falls back to the typical price.
-            mnCurrencyIndicator = 1
+            mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyBase
             ' A recordset opened here is closed here. One passed in by the caller is left open for
             ' the caller.
             If rsFutures Is Nothing Then
@@ -1665,7 +1665,7 @@ Partial Public Class CSymbol
             End If
 
         Else
-            mnCurrencyIndicator = 3
+            mnCurrencyIndicator = enuGlobalCurrencyIndicator.enuGlobalCurrencyNotPresent
             ' A cross starts at zero so the lookups below run.
             mdCurrencyRate = 0
         End If
@@ -1677,19 +1677,19 @@ Partial Public Class CSymbol
             ' when goWorld knows the symbol.
             sLookupSym = sGlobalCurrency & sCommodity.Substring(3, 3)
 
-            If goWorld.FindSymbolEx(sLookupSym, sBogus, sBogus4, sBogus1, sBogus2, sBogus3, nBogus5) Then
+            If goWorld.FindSymbolEx(sLookupSym, sBogus, sName, sCountry, sExchange, sGroup, nSymbolType) Then
                 ' Each live reference taken from the data server is freed straight after its one
                 ' value is read.
-                oRTData = goDataServer.GetReferenceVT(sLookupSym, String.Empty, sBogus4, sBogus1, sBogus2, sBogus3, nBogus5, False, False, Nothing)
-                mdCurrencyRate = Math.Round(oRTData.GetRTFieldDouble(8), 6)
+                oRTData = goDataServer.GetReferenceVT(sLookupSym, String.Empty, sName, sCountry, sExchange, sGroup, nSymbolType, False, False, Nothing)
+                mdCurrencyRate = Math.Round(oRTData.GetRTFieldDouble(enuField.enuFieldLast), 6)
                 goDataServer.FreeReference(oRTData, Nothing)
             End If
 
             If mdCurrencyRate = 0 Then
                 sLookupSym = sCommodity.Substring(0, 3) & sGlobalCurrency
-                If goWorld.FindSymbolEx(sLookupSym, sBogus, sBogus4, sBogus1, sBogus2, sBogus3, nBogus5) Then
-                    oRTData = goDataServer.GetReferenceVT(sLookupSym, String.Empty, sBogus4, sBogus1, sBogus2, sBogus3, nBogus5, False, False, Nothing)
-                    mdCurrencyRate = Math.Round(oRTData.GetRTFieldDouble(8), 6)
+                If goWorld.FindSymbolEx(sLookupSym, sBogus, sName, sCountry, sExchange, sGroup, nSymbolType) Then
+                    oRTData = goDataServer.GetReferenceVT(sLookupSym, String.Empty, sName, sCountry, sExchange, sGroup, nSymbolType, False, False, Nothing)
+                    mdCurrencyRate = Math.Round(oRTData.GetRTFieldDouble(enuField.enuFieldLast), 6)
                     goDataServer.FreeReference(oRTData, Nothing)
                     If mdCurrencyRate <> 0 Then mdCurrencyRate = Math.Round(1 / mdCurrencyRate, 6)
 
@@ -2330,7 +2330,7 @@ Partial Public Class CSymbol
 
 #Region " INSSymbol Property Procedures "
 
-    ' TTP 3871. CSymbol manages its own references now. 
+    ' CSymbol manages its own references now. 
     Public ReadOnly Property Symbol() As String
         Get
             Dim sNativeInfo As String = String.Empty

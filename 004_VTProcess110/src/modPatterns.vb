@@ -515,11 +515,9 @@ Module modPatterns
             " AND [Compression] = [ParCompression] AND [Date] = [parDate]"
         End If
 
-        Dim qDele As dao.QueryDef
         ' A named QueryDef created on the database is stored at once, so the lookup above finds it
         ' on the next call.
-        qDele = goGlobals.gdbProfile.CreateQueryDef(sName, sSQL)
-        Return qDele
+        Return goGlobals.gdbProfile.CreateQueryDef(sName, sSQL)
 
     End Function
 
