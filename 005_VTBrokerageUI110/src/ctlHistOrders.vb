@@ -902,10 +902,10 @@ Friend Class ctlHistOrders
 
         'Add the Multi Leg Name/ISIN information
         '==================================================================================
-        If CType(oOrder, IOrder).MultiLeg Then
+        If oOrder.MultiLeg Then
             tdbHistOrdersLegs.SuspendLayout()
             Try
-                For Each oOrderLeg In CType(oOrder, IOrder).MultiLegs
+                For Each oOrderLeg In oOrder.MultiLegs
                     drOrderLeg = mdtHistOrderLegs.NewRow
                     drOrderLeg("Account Name") = oOrder.AccountName
                     drOrderLeg("Order Number") = oOrder.OrderNumber

@@ -145,9 +145,9 @@ Public Class frmCash
                 Else
                     ' Exactly one option is checked only if nTransType is one of these three
                     ' types. Otherwise no option is checked.
-                    optDeposit.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuDeposit)
-                    optWithdrawal.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuWithdrawal)
-                    optFee.Checked = CBool(tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuFee)
+                    optDeposit.Checked = (tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuDeposit)
+                    optWithdrawal.Checked = (tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuWithdrawal)
+                    optFee.Checked = (tTransaction.nTransType = ZenveLor.IAccount.enuTransactionType.enuFee)
                 End If
 
                 mdAmount = tTransaction.dAmount

@@ -3,7 +3,7 @@ Option Explicit On
 Imports ZenveLor.modOTError
 
 Public Module modBrokerageUI
-    'MM-314 replace OTUtility110.modOTError.InitError with code from modOTError.InitError
+    'replace OTUtility110.modOTError.InitError with code from modOTError.InitError
     Public Sub InitError(ByVal sPath As String, ByVal sLogFileName As String)
         Const sPROCEDURE_NAME As String = "InitError"
         Dim sExtendInfo As String = String.Empty
@@ -20,7 +20,7 @@ Public Module modBrokerageUI
 
     End Sub
 
-    'MM-314 replace OTUtility110.modOTError.ErrorOccurred with code from modOTError.ErrorOccurred
+    'replace OTUtility110.modOTError.ErrorOccurred with code from modOTError.ErrorOccurred
     Public Function ErrorOccurred() As Boolean
         Const sPROCEDURE_NAME As String = "ErrorOccurred"
         Dim sExtendInfo As String = String.Empty
@@ -35,7 +35,7 @@ Public Module modBrokerageUI
 
     End Function
 
-    'MM-314 replace OTUtility110.modOTError.AddFilterException with code from modOTError.AddFilterException
+    'replace OTUtility110.modOTError.AddFilterException with code from modOTError.AddFilterException
     Public Sub AddFilterException(ByVal sExceptionTypeName As String)
         Const sPROCEDURE_NAME As String = "AddFilterException"
         Dim sExtendInfo As String = String.Empty
@@ -49,7 +49,7 @@ Public Module modBrokerageUI
 
     End Sub
 
-    'MM-314 replace OTUtility110.modOTError.AddFilterException with code from modOTError.AddFilterException
+    'replace OTUtility110.modOTError.AddFilterException with code from modOTError.AddFilterException
     Public Sub AddFilterException(ByVal sExceptionTypeName As String, ByVal nErrorNr As Integer)
         Const sPROCEDURE_NAME As String = "AddFilterException"
         Dim sExtendInfo As String = String.Empty
