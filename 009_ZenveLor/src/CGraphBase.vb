@@ -355,7 +355,7 @@ Public MustInherit Class CGraphBase
         ' drawing unaffected.
         nOldStyle = oPCD.LineStyle
         oPCD.LineStyle = nStyle
-        oPCD.Line(0, lUx1, lUy1, lUx2, lUy2, nColor)
+        oPCD.Line(enuLineFlags.Line, lUx1, lUy1, lUx2, lUy2, nColor)
         oPCD.LineStyle = nOldStyle
 
     End Sub

@@ -2055,7 +2055,6 @@ Public MustInherit Class CPlottableBase
         Dim sCatch As String = String.Empty
         Try
             Dim nIndex As Integer
-            Dim nWarmupPeriod As Integer
             Dim fWarmupPeriod As Single
 
             If Not mbParamSet Then Throw New ApplicationException("WarmupPeriod called without to set the parameters first.")
@@ -2067,8 +2066,7 @@ Public MustInherit Class CPlottableBase
                 End If
             Next nIndex
             ' CInt rounds halves to even. For example, 20.5 gives 20 and 21.5 gives 22.
-            nWarmupPeriod = CInt(fWarmupPeriod)
-            Return nWarmupPeriod
+            Return CInt(fWarmupPeriod)
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCatch)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatch, False)
