@@ -327,7 +327,7 @@ Public Class CControlButton
             ' Each factor is 0 or 1, so the product is non-zero only when all of them hold. The
             ' press must be inside, visible, not a tooltip, the left button, and with no modifier
             ' keys.
-            If nMouseOver * TIIf(mbVisible, 1, 0) * TIIf(Not (mnStyle = IVTControls.enuTextureID.enuTextureToolTip), 1, 0) * TIIf(nButton = enuMouseButtons.enuLeftButton, 1, 0) * TIIf(nShift = 0, 1, 0) Then
+            If nMouseOver * TIIf(mbVisible, 1, 0) * TIIf(Not (mnStyle = IVTControls.enuTextureID.enuTextureToolTip), 1, 0) * TIIf(nButton = enuMouseButtons.enuLeftButton, 1, 0) * TIIf(nShift = enuKeyMasks.enuNoMask, 1, 0) Then
                 mbClicked = True
                 SetDirty("IOTGraph_MouseDown")
                 mbMouseOver = True
@@ -395,7 +395,7 @@ Public Class CControlButton
                 If mbVisible = True Then
                     If Not (mnStyle = IVTControls.enuTextureID.enuTextureToolTip) Then
                         If nButton = enuMouseButtons.enuLeftButton Then
-                            If nShift = 0 Then
+                            If nShift = enuKeyMasks.enuNoMask Then
                                 If nMouseOver Then
                                     mbTooltip = False
                                     mdTooltipTime = Now

@@ -248,7 +248,7 @@ Partial Public Class CControlCheckbox
 	Friend Overrides Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOriX As Single, ByVal fOriY As Single) As Boolean
 
 		' nButton = 0 limits hover handling to moves with no button held.
-		If mbEnabled And mbVisible And nButton = 0 And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight Then
+		If mbEnabled And mbVisible And nButton = enuMouseButtons.enuNoButton And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight Then
 			If Not mbMouseOver Then
 				mbMouseOver = True
 				mbDirty = True

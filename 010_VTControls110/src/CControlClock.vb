@@ -359,8 +359,8 @@ Error_Handler:
             moPicture.ClearBuffer(MlBuffer)
 
             ' Rechteck zeichnen
-            moPicture.Line(38, fX, fY, fX + mfWidth - (fPercent / 2), fY + fPercent, mlBackColor)
-            moPicture.Line(22, fX, fY, fX + mfWidth - (fPercent / 2), fY + fPercent, &HFF000000)
+            moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth - (fPercent / 2), fY + fPercent, mlBackColor)
+            moPicture.Line(enuLineFlags.B, fX, fY, fX + mfWidth - (fPercent / 2), fY + fPercent, &HFF000000)
 
             With moPicture
                 'Ganzes Kreissegment zeichnen
@@ -373,7 +373,7 @@ Error_Handler:
                     .Triangle(fX + mfWidth - (fPercent / 2), fY + fPercent / 2, fX + mafCircleX(i), fY + mafCircleY(i), fX + mafCircleX(i + 1), fY + mafCircleY(i + 1), 0, TIIf(bTemp, mlForeColor, CInt(&HFFFFFFFF)))
 
 
-                    .Line(0, fX + mafCircleX(i), fY + mafCircleY(i), fX + mafCircleX(i + 1), fY + mafCircleY(i + 1), &HFF000000)
+                    .Line(enuLineFlags.Line, fX + mafCircleX(i), fY + mafCircleY(i), fX + mafCircleX(i + 1), fY + mafCircleY(i + 1), &HFF000000)
                 Next i
 
                 'rot
@@ -387,24 +387,24 @@ Error_Handler:
                 Next
                 ' The trend needle runs from the centre to the trend point. The index is valid
                 ' because it is clamped to 0..mnSlices.
-                .Line(0, fX + mfWidth - (fPercent / 2), fY + fPercent / 2, fX + mafCircleX(mnTrendSliceIndex), fY + mafCircleY(mnTrendSliceIndex), &HFF000000)
+                .Line(enuLineFlags.Line, fX + mfWidth - (fPercent / 2), fY + fPercent / 2, fX + mafCircleX(mnTrendSliceIndex), fY + mafCircleY(mnTrendSliceIndex), &HFF000000)
 
                 ' Strich für prozentuale Leading indicator, max 5%
-                .Line(0, fX + mfWidth - (fPercent / 2) - 14, fY, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent, &HFF000000)
+                .Line(enuLineFlags.Line, fX + mfWidth - (fPercent / 2) - 14, fY, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent, &HFF000000)
                 For j As Integer = -5 To 5
                     ' Ticks sit j/6 of the half height above or below the middle line, so plus and
                     ' minus 5 lie 1/12 of the height from the top and bottom edges. Even j gives a
                     ' 4 px tick and odd j a 2 px tick, both ending at the circle centre x.
-                    .Line(0, fX + mfWidth - (fPercent / 2) - (14 - TIIf(j Mod 2 = 0, 10, 12)), fY + (1 - (j / 6)) * fPercent / 2, fX + mfWidth - (fPercent / 2), fY + (1 - (j / 6)) * fPercent / 2, &HFF404040)
+                    .Line(enuLineFlags.Line, fX + mfWidth - (fPercent / 2) - (14 - TIIf(j Mod 2 = 0, 10, 12)), fY + (1 - (j / 6)) * fPercent / 2, fX + mfWidth - (fPercent / 2), fY + (1 - (j / 6)) * fPercent / 2, &HFF404040)
                 Next
 
                 ' Leading Indicator, negativ und positiv
-                .Line(0, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + fPercent / 2, &HFF000000)
+                .Line(enuLineFlags.Line, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + fPercent / 2, &HFF000000)
                 ' The bar runs from the middle line to (1 - value) of the half height. With
                 ' fPercent = 100, a value of 0.5 ends 25 px above the middle and -0.5 ends 25 px
                 ' below. A value of 1 reaches the top edge.
-                .Line(38, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + ((1 - mfLeadingIndicatorPositive) * fPercent / 2), mlColorUp)
-                .Line(38, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + ((1 - mfLeadingIndicatorNegative) * fPercent / 2), mlColorDown)
+                .Line(enuLineFlags.BF, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + ((1 - mfLeadingIndicatorPositive) * fPercent / 2), mlColorUp)
+                .Line(enuLineFlags.BF, fX + mfWidth - (fPercent / 2) - 14, fY + fPercent / 2, fX + mfWidth - (fPercent / 2), fY + ((1 - mfLeadingIndicatorNegative) * fPercent / 2), mlColorDown)
 
             End With
 
@@ -435,19 +435,19 @@ Error_Handler:
     End Sub
 
     Private Sub DrawSimpleButton(ByVal bDown As Boolean, ByVal fX As Single, ByVal fY As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal lBackgroundColor As Integer)
-        moPicture.Line(38, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
+        moPicture.Line(enuLineFlags.BF, fX, fY, fX + fWidth, fY + fHeight, lBackgroundColor)
         If bDown = True Then
-            moPicture.Line(0, fX, fY, fX + fWidth, fY, &HFF000000)
-            moPicture.Line(0, fX, fY, fX, fY + fHeight, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, fX, fY, fX + fWidth, fY, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, fX, fY, fX, fY + fHeight, &HFF000000)
 
-            moPicture.Line(0, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFC0C0C0)
-            moPicture.Line(0, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFC0C0C0)
+            moPicture.Line(enuLineFlags.Line, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFFC0C0C0)
+            moPicture.Line(enuLineFlags.Line, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFFC0C0C0)
         Else
-            moPicture.Line(0, fX, fY, fX + fWidth, fY, &HFFC0C0C0)
-            moPicture.Line(0, fX, fY, fX, fY + fHeight, &HFFC0C0C0)
+            moPicture.Line(enuLineFlags.Line, fX, fY, fX + fWidth, fY, &HFFC0C0C0)
+            moPicture.Line(enuLineFlags.Line, fX, fY, fX, fY + fHeight, &HFFC0C0C0)
 
-            moPicture.Line(0, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFF000000)
-            moPicture.Line(0, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, fX + fWidth, fY, fX + fWidth, fY + fHeight, &HFF000000)
+            moPicture.Line(enuLineFlags.Line, fX, fY + fHeight, fX + fWidth, fY + fHeight, &HFF000000)
         End If
     End Sub
 
@@ -527,7 +527,7 @@ Error_Handler:
         If (fX >= (mfX + fOriX)) And (fX <= (mfX + fOriX + mfWidth)) And (fY >= (mfY + fOriY)) And (fY <= (mfY + fOriY + mfHeight)) And mbEnabled And mbVisible Then
 
             ' Only a plain left press starts drag and drop.
-            If (nButton = enuMouseButtons.enuLeftButton) And (nShift = 0) Then moClient.DragDropStart(msName)
+            If (nButton = enuMouseButtons.enuLeftButton) And (nShift = enuKeyMasks.enuNoMask) Then moClient.DragDropStart(msName)
             ' Reset on each press. While it is True, MouseUp does not report the click to the
             ' client.
             mbDropped = False
@@ -601,7 +601,7 @@ Error_Handler:
 
             ' Non-left or modified releases go to the client with cancel False and skip both
             ' buttons.
-            If (nButton <> enuMouseButtons.enuLeftButton) Or (nShift <> 0) Then
+            If (nButton <> enuMouseButtons.enuLeftButton) Or (nShift <> enuKeyMasks.enuNoMask) Then
                 moClient.SetClickedClock(nButton, nShift, msName, mbAlertActive, mbAlertsEnabled, mbAlertsVisible, False)
                 mbClicked = False
                 SetDirty("IOTGraph_MouseUp")

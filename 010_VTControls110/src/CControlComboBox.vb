@@ -420,7 +420,7 @@ Imports ZenveLor
 
 
         ' Step 1:  check if mouse is inside the control
-        If (fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth) And (mbClicked Or (mbEnabled And mbVisible And nButton = 0 And fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight)) Then
+        If (fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth) And (mbClicked Or (mbEnabled And mbVisible And nButton = ZenveLor.enuMouseButtons.enuNoButton And fY >= mfY + fOriY And fY <= mfY + fOriY + mfHeight)) Then
             ' Step 2: if mouse enter the component, repaint it.
 
             If (mbMouseOver = False) Then
@@ -446,7 +446,7 @@ Imports ZenveLor
 
             ' The tooltip appears only after the pointer has rested 3 seconds with no button held.
             ' Entering, pressing or leaving the control resets that timer.
-            If (nButton = 0) And (mbTooltip = False) And (Now.Subtract(mdTooltipTime).TotalSeconds >= 3) Then
+            If (nButton = ZenveLor.enuMouseButtons.enuNoButton) And (mbTooltip = False) And (Now.Subtract(mdTooltipTime).TotalSeconds >= 3) Then
 
                 mbTooltip = True
                 moClient.ShowToolTip(msToolTip, fX, fY)

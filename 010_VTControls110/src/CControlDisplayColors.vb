@@ -71,14 +71,14 @@ Imports ZenveLor.modOTError
         fStep = mfWidth / (UBound(malColors) + 1)
 
         For i = 0 To UBound(malColors)
-            moPicture.Line(38, mfX + (fStep * i), mfY, mfX + (fStep * (i + 1)), mfY + mfHeight, malColors(i))
+            moPicture.Line(enuLineFlags.BF, mfX + (fStep * i), mfY, mfX + (fStep * (i + 1)), mfY + mfHeight, malColors(i))
         Next
 
         'Draw boundaries
         i = 150
         ' The marker sits at the centre of band 150 whatever the list length; with fStep 2 it
         ' lands 301 units right of mfX.
-        moPicture.Line(0, mfX + (fStep * (i + 0.5F)), mfY, mfX + (fStep * (i + 0.5F)), mfY + mfHeight, &HFF000000)
+        moPicture.Line(enuLineFlags.Line, mfX + (fStep * (i + 0.5F)), mfY, mfX + (fStep * (i + 0.5F)), mfY + mfHeight, &HFF000000)
     End Sub
 
 	Friend Overrides Sub Draw(fX As Single, fY As Single, fWidth As Single, fHeight As Single)

@@ -274,7 +274,7 @@ Public Class CControlOptionButton
     Friend Overrides Function MouseDown(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOriX As Single, ByVal fOriY As Single) As Boolean
         'figure out if we were just clicked
         If (fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And _
-            fY <= mfY + fOriY + mfHeight) And mbEnabled = True And mbVisible = True And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = 0 Then
+            fY <= mfY + fOriY + mfHeight) And mbEnabled = True And mbVisible = True And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = ZenveLor.enuKeyMasks.enuNoMask Then
             ' Only a plain left press with no modifier keys gets here. Pressing hides any tooltip
             ' and restarts the 3-second tooltip delay.
             mbClicked = True
@@ -294,7 +294,7 @@ Public Class CControlOptionButton
         ' tooltip appears once the pointer is over it with no button down and 3 seconds have
         ' passed since mdTooltipTime was last reset. After that it is shown again on every move,
         ' so it follows the pointer.
-        If (mbEnabled = True And mbVisible = True And (nButton = ZenveLor.enuMouseButtons.enuNoButton Or nButton = ZenveLor.enuMouseButtons.enuLeftButton) And nShift = 0 And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And _
+        If (mbEnabled = True And mbVisible = True And (nButton = ZenveLor.enuMouseButtons.enuNoButton Or nButton = ZenveLor.enuMouseButtons.enuLeftButton) And nShift = ZenveLor.enuKeyMasks.enuNoMask And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And _
             fY <= mfY + fOriY + mfHeight) Then
 
             'handle mouseover effects
@@ -332,7 +332,7 @@ Public Class CControlOptionButton
     End Function
 
     Friend Overrides Function MouseUp(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOriX As Single, ByVal fOriY As Single) As Boolean
-        If (mbClicked = True And mbEnabled = True And mbVisible = True And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = 0 And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And _
+        If (mbClicked = True And mbEnabled = True And mbVisible = True And nButton = ZenveLor.enuMouseButtons.enuLeftButton And nShift = ZenveLor.enuKeyMasks.enuNoMask And fX >= mfX + fOriX And fX <= mfX + fOriX + mfWidth And fY >= mfY + fOriY And _
             fY <= mfY + fOriY + mfHeight) Then
             mbClicked = False
             SetDirty("IOTGraph_MouseUp")

@@ -474,7 +474,7 @@ Public Class CControlStatusbar
                     ' The tooltip appears only after the pointer has hovered with no button held
                     ' for 3 seconds since the last click or exit reset mdTooltipTime. Once shown,
                     ' it follows the pointer and switches text to the panel underneath.
-                    If nButton = 0 And Not (mbTooltip) And Now().Subtract(mdTooltipTime).TotalSeconds >= 3 Then
+                    If nButton = enuMouseButtons.enuNoButton And Not (mbTooltip) And Now().Subtract(mdTooltipTime).TotalSeconds >= 3 Then
                         mbTooltip = True
                         moClient.ShowToolTip(matPanels(nPanel).sToolTip, fX, fY)
                     ElseIf mbTooltip Then
