@@ -103,7 +103,7 @@ Public Class CSystemBLOK : Inherits CSystemBase
             ' This runs once per bar over the whole range. When the average at lRec is read,
             ' bodies are filled only up to lRec. A False result adds no signal for that bar.
             If oIndicators.indSimpleMovAvg(nStartRec, _
-                                           CInt(oDP.NumRec), _
+                                           oDP.NumRec, _
                                            afIndValue, _
                                            nPeriod, _
                                            afBodySize) Then
