@@ -2038,13 +2038,11 @@ retry:
 	''' The colour is read as a plain Integer, with no ARGB or Win32 conversion.
 	''' </summary>
 	Private Function INSDisplaySettings_LineColor(ByVal sSection As String, ByVal sItem As String, ByVal lDefaultColor As Integer) As Integer Implements INSDisplaySettings.LineColor
-		Dim lRet As Integer = LoadData(sSection, sItem, lDefaultColor)
-		Return lRet
+		Return LoadData(sSection, sItem, lDefaultColor)
 	End Function
 
 	Private Function INSDisplaySettings_LineStyle(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineStyle As enuLineStyle) As enuLineStyle Implements INSDisplaySettings.LineStyle
-		Dim lRet As enuLineStyle = CType(LoadData(sSection, sItem, CInt(nDefaultLineStyle)), enuLineStyle)
-		Return lRet
+		Return CType(LoadData(sSection, sItem, CInt(nDefaultLineStyle)), enuLineStyle)
 	End Function
 
 	''' <summary>
@@ -2052,8 +2050,7 @@ retry:
 	''' OverflowException.
 	''' </summary>
 	Private Function INSDisplaySettings_LineWidth(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineWidth As Short) As Short Implements INSDisplaySettings.LineWidth
-		Dim lRet As Short = LoadData(sSection, sItem, nDefaultLineWidth)
-		Return lRet
+		Return LoadData(sSection, sItem, nDefaultLineWidth)
 	End Function
 
 	Private Function INSINI_LoadBoolean(ByVal sSection As String, ByVal sItem As String, ByVal bDefaultData As Boolean) As Boolean Implements INSINI.LoadBoolean

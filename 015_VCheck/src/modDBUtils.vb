@@ -945,7 +945,6 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
     ''' </summary>
     <CLSCompliant(False)> _
     Public Function DAOCreateTable(ByVal oDB As DAO.Database, ByVal sTableName As String) As DAO.TableDef
-        Dim tbTable As DAO.TableDef
         Dim sNativeStack As String = String.Empty
         Try
             'assume that the database is already open
@@ -953,8 +952,7 @@ Public Const gsDSN As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:E
             If DAOTableExists(oDB, sTableName) Then
                 oDB.TableDefs.Delete(sTableName)
             End If
-            tbTable = oDB.CreateTableDef(sTableName)
-            Return tbTable
+            Return oDB.CreateTableDef(sTableName)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace() & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
