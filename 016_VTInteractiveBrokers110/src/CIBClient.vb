@@ -2277,7 +2277,7 @@ Public Class CIBClient
                     ' IBSymbolTypeToDalriza maps to -1 is ignored.
                     nSymbolType = CIBUtils.IBSymbolTypeToDalriza(oContract.m_secType)
 
-                    If nSymbolType = -1 Then Exit Sub
+                    If nSymbolType = VT.enuSymbolType.enuSymbolTypeInvalid Then Exit Sub
 
                     If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then
                         ' Options are resolved through their underlyer, which is looked up as a
@@ -2762,7 +2762,7 @@ Public Class CIBClient
 
             nSymbolType = CIBUtils.IBSymbolTypeToDalriza(oContract.m_secType)
 
-            If nSymbolType = -1 Then Exit Sub
+            If nSymbolType = VT.enuSymbolType.enuSymbolTypeInvalid Then Exit Sub
 
             ' Options are resolved through their underlyer, which is looked up as a stock.
             If nSymbolType = VT.enuSymbolType.enuSymbolTypeOption Then

@@ -249,7 +249,7 @@ Friend Class CIBUtils
             Case StrComp(sSecurityType, SYMBOL_TYPE_FOREX, CompareMethod.Text) = 0
                 Return enuSymbolType.enuSymbolTypeForex
             Case Else
-                Return -1
+                Return enuSymbolType.enuSymbolTypeInvalid
         End Select
     End Function
 
