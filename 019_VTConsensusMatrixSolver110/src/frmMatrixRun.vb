@@ -300,7 +300,7 @@ Public Class frmMatrixRun
             ReDim mafCertaintyShort(moMatrix.Epochs)
         End If
         Dim sSymbolDisplay As String
-        If Not sSymbol Is Nothing AndAlso sSymbol <> String.Empty Then sSymbolDisplay = CStr(TL(" - Symbol: " & sSymbol))
+        If Not sSymbol Is Nothing AndAlso sSymbol <> String.Empty Then sSymbolDisplay = TL(" - Symbol: " & sSymbol)
         ' sSymbolDisplay stays Nothing when no symbol is given, so the title is just the base
         ' text.
         Me.Text = TL("Train Matrix" & sSymbolDisplay)
