@@ -22,7 +22,7 @@ Public Class CGuppyCBLSystem
     ''' exception is logged, the function returns its default False.
     ''' </summary>
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
-        Dim acs As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If (ParameterValue(0) < 0) OrElse (ParameterValue(0) > 4) Then
@@ -33,14 +33,14 @@ Public Class CGuppyCBLSystem
 
             ValidParameters = True
 
-        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
-        Dim acs As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afPivotArr() As Single
@@ -61,14 +61,14 @@ Public Class CGuppyCBLSystem
                 If afPivotArr(lRec) < 0 Then oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             Next lRec
 
-        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
-        Dim acs As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afPivotArr() As Single
@@ -90,8 +90,8 @@ Public Class CGuppyCBLSystem
                 If (afPivotArr(lRec) < 0) And (lRec >= nStartRec) And (lRec <= nEndRec) Then oSignals.AddSignal(enuSignals.enuSignalsShort, lRec)
             Next lRec
 
-        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub

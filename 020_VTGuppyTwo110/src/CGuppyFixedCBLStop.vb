@@ -20,7 +20,7 @@ Public Class CGuppyFixedCBLStop
     ''' touch replaces it and sets nSigExit.
     ''' </summary>
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryPrice As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByRef tExitInfo As INSStops.TypeExitInfo)
-        Dim acs As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afCBL() As Single
@@ -90,8 +90,8 @@ Public Class CGuppyFixedCBLStop
                 Next lRec
 
             End If
-        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub
@@ -101,7 +101,7 @@ Public Class CGuppyFixedCBLStop
     ''' bar, running to its exit bar.
     ''' </summary>
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short)
-        Dim acs As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afCBLhi() As Single, afCBLlo() As Single
@@ -147,21 +147,21 @@ Public Class CGuppyFixedCBLStop
                 bNextTrade = oSignals.GetNextTrade(lNextRec, lEntryRec, lExitRec, lNextRec, lLineStyle, fLevel, bLong)
             Loop
 
-        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+        Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub
 
     Public Overrides ReadOnly Property Summary() As String
         Get
-            Dim acs As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Return "Guppy Fixed CBL Stop"
 
-            Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), acs)
-                modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & acs, False)
+            Catch oExc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(oExc, Err.Number, Err.Description, oExc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
             ' Reached only after an exception has been logged.
