@@ -16,16 +16,16 @@ Public Class CSystemCCID
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
         Const csPROC As String = "WarmupPeriod"
-        Dim sCodeLocation As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             ' Warm-up is twice the CCI periods; for example, 20 gives 40.
             WarmupPeriod = CInt(afMaxParm(0)) * 2
 
-        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCodeLocation)
+        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 
-            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCodeLocation, False)
+            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -34,30 +34,30 @@ Public Class CSystemCCID
     Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase)
 
         Const csPROC As String = "CreateSignals"
-        Dim sCodeLocation As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Call RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False)
 
-        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCodeLocation)
+        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 
-            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCodeLocation, False)
+            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub
     Public Overrides Sub CreatePlot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
 
         Const csPROC As String = "CreatePlot"
-        Dim sCodeLocation As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Call RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True)
 
-        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCodeLocation)
+        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
 
-            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCodeLocation, False)
+            Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & "" & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Sub

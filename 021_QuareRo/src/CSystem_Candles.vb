@@ -88,7 +88,7 @@ Public Class CSystemCHAP
         End If
 
         'run the system to create Signals
-        Call GenerateSignalsCHAP(lStartRec, lEndRec, fLevel1, fLevel2, afChaikinOsc, CType(oSignals, ZenveLor.CSignalsBase))
+        Call GenerateSignalsCHAP(lStartRec, lEndRec, fLevel1, fLevel2, afChaikinOsc, oSignals)
 
         If (bPlot = True) Then
 
