@@ -23,7 +23,7 @@ Public Class CShortTurtleInd
         'Plots the last trade indicator together with its high/low range
         '\Params: 0: EntryPeriods, 1: ExitPeriods, 2: ExitSize, 3: ATRPeriods
 
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         ' Exceptions are caught only when FilterNativeException accepts them in the When filter,
         ' which runs before the stack unwinds, so the native exception pointers are still
@@ -68,8 +68,8 @@ Public Class CShortTurtleInd
                 Call oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afLongEP, Me.ArrLineColor(0), Me.ArrLineStyle(0), Me.ArrLineWidth(0), afLongIndicator, afShortIndicator)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -77,7 +77,7 @@ Public Class CShortTurtleInd
 
         'Will use this routine to supply both the long and the short indicators
         '\Params: 0: EntryPeriods, 1: ExitPeriods, 2: ExitSize, 3: ATRPeriods
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ReDim afLongIndicator(oDP.NumRec - 1)
@@ -96,8 +96,8 @@ Public Class CShortTurtleInd
                 Return True
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 

@@ -23,7 +23,7 @@ Public Class CTurtleATRChannel
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 4 parameters are:
         '\Params: 0: Numer of Periods, 1: Upper Multiplier, 2: Lower Multiplier, 3: ATR Periods
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Plotting covers every record. CreateSignals uses the caller's range and draws
@@ -31,8 +31,8 @@ Public Class CTurtleATRChannel
             Call RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1), Me.ParameterValue(2), Me.ParameterValue(3))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -40,14 +40,14 @@ Public Class CTurtleATRChannel
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
         'Runs like the FastTradeIndicators. The additional 4 parameters are:
         '\Params: 0: Numer of Periods, 1: Upper Multiplier, 2: Lower Multiplier, 3: ATR Periods
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Call RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1), Me.ParameterValue(2), Me.ParameterValue(3))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -55,15 +55,15 @@ Public Class CTurtleATRChannel
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
         '\Params: 0: SMA Periods, 1: Upper Multiplier, 2: Lower Multiplier, 3: ATR Periods
 
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' The longer of parameters 0 and 3 sets the reported warmup. If an accepted exception is caught, the
             ' function returns 0.
             WarmupPeriod = CInt(System.Math.Max(afMaxParam(0), afMaxParam(3)))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

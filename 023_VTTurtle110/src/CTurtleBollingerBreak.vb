@@ -20,7 +20,7 @@ Public Class CTurtleBollingerBreak
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
         '\Params: 0: Numer of Periods, 1: StDev Multiplier
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Plotting covers every record. CreateSignals uses the caller's range and draws
@@ -28,8 +28,8 @@ Public Class CTurtleBollingerBreak
             Call RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -37,29 +37,29 @@ Public Class CTurtleBollingerBreak
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
         '\Params: 0: Numer of Periods, 1: StDev Multiplier
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Call RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
         'Required to know total warmup period for the system
 
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Warmup is parameter 0, the period count. If an accepted exception is caught, the
             ' function returns 0.
             WarmupPeriod = CInt(afMaxParam(0))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

@@ -20,7 +20,7 @@ Public Class CTurtleDualSMA
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
         '\Params: 0: First Periods, 1: Second Periods
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Plotting covers every record. CreateSignals uses the caller's range and draws
@@ -28,37 +28,37 @@ Public Class CTurtleDualSMA
             Call RunSignals(0, oDP.NumRec - 1, oDP, oSignals, oIndicators, oPlot, True, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides Sub CreateSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
         'Runs like the FastTradeIndicators. The additional 2 parameters are:
         '\Params: 0: First Periods, 1: Second Periods
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Call RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, Me.manLineColor, Me.manLineStyle, Me.manLineWidth, _
                             Me.ParameterValue(0), Me.ParameterValue(1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
         'Required to know total warmup period for the system
 
-        Dim sNT As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Warmup is parameter 1, the second period, plus one bar. If an accepted exception is
             ' caught, the function returns 0.
             WarmupPeriod = CInt(afMaxParam(1)) + 1
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNT)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNT, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     Private Shared Sub RunSignals(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal bPlot As Boolean, ByVal anColor() As Int32, ByVal anStyle() As enuLineStyle, ByVal anWidth() As Short, ByVal nFPeriods As Integer, ByVal nSPeriods As Integer)

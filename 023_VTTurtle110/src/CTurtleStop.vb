@@ -180,11 +180,9 @@ ExitProc:
             Dim sMsg As String = String.Empty
             Try
                 Dim fATRTimes As Single
-                Dim sTmp As String
 
                 fATRTimes = ParameterValue(0)
-                sTmp = "Turtle stop with a Lookback of " & Format$(fATRTimes) & " points."
-                Return sTmp
+                Return "Turtle stop with a Lookback of " & Format$(fATRTimes) & " points."
             Catch exc As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, False)
                 Exit Property
