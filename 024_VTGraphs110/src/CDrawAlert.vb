@@ -89,13 +89,13 @@ Public Class CDrawAlert
                         If moDP IsNot Nothing Then
                             ' Without a data source X reads as the current time, and SetProperties
                             ' ignores written X values.
-                            GetProperties = ConvertTBOToDate(mfX1, moDP, .bShowAcrossTimeframes, DirectCast(.nPeriod, enuPeriodicity), .nCompression)
+                            GetProperties = ConvertTBOToDate(mfX1, moDP, .bShowAcrossTimeframes, .nPeriod, .nCompression)
                         Else
                             GetProperties = Now()
                         End If
                     Case enuTrendlineProp.enuLinePropDate2
                         If moDP IsNot Nothing Then
-                            GetProperties = ConvertTBOToDate(mfX2, moDP, .bShowAcrossTimeframes, DirectCast(.nPeriod, enuPeriodicity), .nCompression)
+                            GetProperties = ConvertTBOToDate(mfX2, moDP, .bShowAcrossTimeframes, .nPeriod, .nCompression)
                         Else
                             GetProperties = Now()
                         End If
@@ -396,7 +396,7 @@ Public Class CDrawAlert
             End If
 
             MouseDown = (rnSelect <> enuSelect.enuSelectNone)
-            Selected = CBool(rnSelect <> enuSelect.enuSelectNone)
+            Selected = rnSelect <> enuSelect.enuSelectNone
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

@@ -794,7 +794,7 @@ Public Class CDrawEights
             oSettingsForm = New frmTrendLineSet
             oSettingsForm.Initialize(Me, moPCD)
             ' nSubType 7 gets the Eights title; any other subtype gets the Fibonacci one.
-            oSettingsForm.Text = TL(IIf(moSettings.nSubType = 7, "Eights Study Settings", "Fibonacci Retracement Settings"))
+            oSettingsForm.Text = TL(IIf(moSettings.nSubType = enuGraphType.enuGraphTypeEights, "Eights Study Settings", "Fibonacci Retracement Settings"))
             oSettingsForm.ShowDialog()
 
             ' Reports whether the dialog changed any settings.
@@ -969,7 +969,7 @@ Public Class CDrawEights
         moPCD.DrawMode = lDrawMode
         ' Handles are drawn solid and 1 px wide in device units. Style, width and draw mode are
         ' restored afterwards, but DrawScale is left at 0.
-        moPCD.LineStyle = 0
+        moPCD.LineStyle = enuLineStyle.enuLineStyleSolid
         moPCD.LineWidth = 1
         moPCD.ForeColor = moSettings.lColor
         moPCD.DrawScale = 0

@@ -66,7 +66,7 @@ Imports VelnoMex
         Dim nRec As Integer
         Dim lLineStyle As ZenveLor.enuLineStyle
         Dim nDrawMode As ZenveLor.enuPCDDrawMode
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -105,14 +105,14 @@ Imports VelnoMex
                 Next nRec
                 ' The leg from point 1 to point 2 is drawn after the levels with a fixed style,
                 ' not the user's line style.
-                moPCD.LineStyle = 1
+                moPCD.LineStyle = enuLineStyle.enuLineStyleDash
                 moPCD.Line(0, mfX1, mfY1, mfX2, mfY2, moSettings.lColor)
                 moPCD.DrawScale = 0
                 ' The caller's draw mode is restored so later graphs are not drawn in XOR.
                 moPCD.DrawMode = nDrawMode
             End With
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub 'Draw
@@ -123,7 +123,7 @@ Imports VelnoMex
     ''' </summary>
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
         Dim dTmp As Date
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -180,14 +180,14 @@ Imports VelnoMex
                         GetProperties = 0
                 End Select
             End With
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'GetProperties
 
     Public Overrides Function GetSettings() As Byte()
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -214,26 +214,26 @@ Imports VelnoMex
                     GetSettings = moSettings.WriteToBinary()
                 End If
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'GetSettings
 
     Public Overrides Function GetTag() As Object
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             GetTag = moSettings.lTag
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'GetTag
 
     Public Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture, ByVal oGraphManager As ZenveLor.IOTGraphManager, ByVal oDP As ZenveLor.COTDPBase)
         Dim vRes As Object
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -271,15 +271,15 @@ Imports VelnoMex
                     mbRealLine = False
                 End If
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub 'Initialize
 
     Public Overrides Function MouseDown(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
         Dim nTmp As enuSelect
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -307,7 +307,7 @@ Imports VelnoMex
                     mnSelect = nTmp
                     ' Set only when a handle or level line was hit; it gates MouseMove and
                     ' MouseUp.
-                    mbMouseIn = CBool(mnSelect <> enuSelect.enuSelectNone)
+                    mbMouseIn = mnSelect <> enuSelect.enuSelectNone
                     ' Start of the drag in user units, used by MouseMove for whole-figure moves.
                     mfX = moPCD.XDevToUser(fX, mlScale)
                     mfY = moPCD.YDevToUser(fY, mlScale)
@@ -320,11 +320,11 @@ Imports VelnoMex
                 End If
                 ' Returns True when the click hit a handle or a level line; the selected flag
                 ' follows the same test.
-                MouseDown = CBool(nTmp <> enuSelect.enuSelectNone)
-                .Selected = CBool(nTmp <> enuSelect.enuSelectNone)
+                MouseDown = nTmp <> enuSelect.enuSelectNone
+                .Selected = nTmp <> enuSelect.enuSelectNone
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'MouseDown
@@ -333,7 +333,7 @@ Imports VelnoMex
         Dim lX As Single
         Dim lY As Single
         Dim bMagnet As Boolean
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -367,14 +367,14 @@ Imports VelnoMex
                 mfX = lX
                 mfY = lY
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'MouseMove
 
     Public Overrides Function MouseUp(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -401,19 +401,19 @@ Imports VelnoMex
                 End If
                 MouseUp = True
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'MouseUp
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim z As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Name = "CDrawFibonacciExt: " & CStr(If(moDP Is Nothing, "", moDP.Symbol))
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -421,11 +421,11 @@ Imports VelnoMex
 
     Public Overrides Property Selected() As Boolean
         Get
-            Dim z As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Selected = mbSelected
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -441,7 +441,7 @@ Imports VelnoMex
 
     Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
         Dim bChanged As Boolean
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -492,14 +492,14 @@ Imports VelnoMex
                 ' to the caller.
                 If bChanged And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub 'SetProperties
 
     Public Overrides Sub SetSettings(ByVal oValue() As Byte)
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
@@ -521,51 +521,51 @@ Imports VelnoMex
                     End If
                 End If
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub 'SetSettings
 
     Public Overrides Sub SetTag(ByVal oValue As Object)
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             moSettings.lTag = CInt(oValue)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub 'SetTag
 
     Public Overrides ReadOnly Property Type() As ZenveLor.enuGraphType
         Get
-            Dim z As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 [Type] = ZenveLor.enuGraphType.enuGraphTypeFibonacciExt
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
     End Property 'Type
 
     Public Overrides Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             With Me
                 If moPCD Is Nothing Or moDP Is Nothing Then Exit Function
                 Delete = CBool(DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) <> enuSelect.enuSelectNone)
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'Delete
 
     Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim frmSettings As New frmTrendLineSet
@@ -576,15 +576,15 @@ Imports VelnoMex
                 DoSettings = frmSettings.SettingsChanged
                 frmSettings.Dispose()
             End With 'Me
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'DoSettings
 
     Public Overrides ReadOnly Property IsEmpty() As Boolean
         Get
-            Dim z As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 With Me
                     ' Only reports empty when a data feed is attached and the figure is not
@@ -592,8 +592,8 @@ Imports VelnoMex
                     ' two coincident points make it empty. With no feed it is always False.
                     IsEmpty = CBool(Not (moDP Is Nothing) And (Not mbSelected) And (mfX1 <= 0 Or mfX2 <= 0 Or mfX3 < 0 Or (mfX1 = mfX2 And mfY1 = mfY2) Or (mfX2 = mfX3 And mfY2 = mfY3) Or (mfX1 = mfX3 And mfY1 = mfY3)))
                 End With 'Me
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -611,7 +611,7 @@ Imports VelnoMex
         Dim tP2L As ZenveLor.TypePoint
         Dim tMinR As ZenveLor.TypePoint
         Dim tMaxR As ZenveLor.TypePoint
-        Dim z As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If dMinX > dMaxX Then
@@ -680,8 +680,8 @@ Imports VelnoMex
                 .fY2 = CSng(tP2L.dY)
             End With 'moSettings
             IsOutdated = False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), z)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & z, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function 'IsOutdated

@@ -62,7 +62,7 @@ Imports VelnoMex.modGraphUtils
                 ByVal nStartRec As Integer, _
                 ByVal nEndRec As Integer _
             )
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If moPCD Is Nothing Or moDP Is Nothing Then Exit Sub
             If moDP.NumRec = 0 Then Exit Sub
@@ -108,15 +108,15 @@ Imports VelnoMex.modGraphUtils
             ' Ripristino delle impostazioni originali
             moPCD.DrawScale = 0
             moPCD.DrawMode = nDrawMode
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Select Case nPropId
@@ -164,15 +164,15 @@ Imports VelnoMex.modGraphUtils
                 Case Else ' Nadda!
                     GetProperties = 0
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetSettings() As Byte()
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' An empty drawing is not persisted, and Nothing is returned instead of a settings
@@ -198,26 +198,26 @@ Imports VelnoMex.modGraphUtils
             End If
             moSettings.nRealLine = mbRealLine
             GetSettings = moSettings.WriteToBinary
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetTag() As Object
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             GetTag = moSettings.lTag
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moDP = oDP
             moPCD = oPicture
@@ -254,36 +254,36 @@ Imports VelnoMex.modGraphUtils
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides ReadOnly Property IsEmpty() As Boolean
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 ' This is never True without a data provider or while selected. Otherwise the
                 ' drawing is empty when either X is at or below 0, or when both ends coincide.
                 IsEmpty = Not (moDP Is Nothing) And Not mbSelected And (mfX1 <= 0 Or mfX2 <= 0 Or (mfX1 = mfX2 And mfY1 = mfY2))
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function IsOutdated(ByVal oDP As COTDPBase, ByVal dMinX As Date, ByVal dMaxX As Date, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' this graph is always updated
             IsOutdated = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -296,7 +296,7 @@ Imports VelnoMex.modGraphUtils
                     ByVal fOri_Y As Single,
                     ByVal fWidth As Single,
                     ByVal fHeight As Single) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             'Set Ori_ and Width x accessing in other functions
             mfOri_X = fOri_X
@@ -346,9 +346,9 @@ Imports VelnoMex.modGraphUtils
             ' Any button selects or clears the selection. Only the left button starts a drag.
             MouseDown = nSelect <> enuSelect.enuSelectNone
             Selected = (nSelect <> enuSelect.enuSelectNone)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -361,7 +361,7 @@ Imports VelnoMex.modGraphUtils
                     ByVal fOri_Y As Single,
                     ByVal fWidth As Single,
                     ByVal fHeight As Single) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             If Not mbMouseIn Then Return False
@@ -406,9 +406,9 @@ Imports VelnoMex.modGraphUtils
             mfX = fX_
             mfY = fY_
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -421,7 +421,7 @@ Imports VelnoMex.modGraphUtils
                     ByVal fOri_Y As Single,
                     ByVal fWidth As Single,
                     ByVal fHeight As Single) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             If Not mbMouseIn Then Return False
@@ -454,24 +454,24 @@ Imports VelnoMex.modGraphUtils
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Name = "CDrawParallelLines: "
                 If Not moDP Is Nothing Then
                     Name = Name & moDP.Symbol
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -479,12 +479,12 @@ Imports VelnoMex.modGraphUtils
 
     Public Overrides Property Selected() As Boolean
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Selected = mbSelected
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -499,7 +499,7 @@ Imports VelnoMex.modGraphUtils
     End Property
 
     Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim bChanged As Boolean
@@ -547,15 +547,15 @@ Imports VelnoMex.modGraphUtils
             ' left for the caller to redraw.
             If bChanged And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Sub SetSettings(ByVal oValue() As Byte)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moSettings.LoadFromBinary(oValue)
             mbRealLine = moSettings.nRealLine
@@ -570,32 +570,32 @@ Imports VelnoMex.modGraphUtils
                     mfDistance = moSettings.fDistance
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Sub SetTag(ByVal oValue As Object)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moSettings.lTag = CInt(oValue)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides ReadOnly Property Type() As enuGraphType
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Type = enuGraphType.enuGraphTypeParallelLines
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -605,19 +605,19 @@ Imports VelnoMex.modGraphUtils
     ''' This only reports whether the point hits either line. It removes nothing itself.
     ''' </summary>
     Public Overrides Function [Delete](ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If moPCD Is Nothing Or moDP Is Nothing Then Exit Function
             Delete = (DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) <> enuSelect.enuSelectNone)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim oSet As New frmTrendLineSet
             oSet.Initialize(Me, moPCD)
@@ -626,9 +626,9 @@ Imports VelnoMex.modGraphUtils
             ' This is True only when the modal dialog reports a change.
             DoSettings = oSet.SettingsChanged
             oSet.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                    "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

@@ -281,7 +281,7 @@ Public Class CDrawPitchfork
 	End Sub
 	
 	Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		Dim nMode As ZenveLor.enuPCDDrawMode
 		
 		Dim fYH As Single
@@ -335,13 +335,13 @@ Public Class CDrawPitchfork
 			
 			moPCD.DrawScale = 0
 			moPCD.DrawMode = nMode
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
 	
 	Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Try
 			Select Case nPropId
@@ -420,13 +420,13 @@ Public Class CDrawPitchfork
 					GetProperties = 0
 					
 			End Select
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Function GetSettings() As Byte()
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Try
 			' An empty drawing is saved as Nothing.
@@ -454,23 +454,23 @@ Public Class CDrawPitchfork
 			moSettings.nRealLine = mbRealLine
 			
 			GetSettings = moSettings.WriteToBinary()
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Function GetTag() As Object
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		Try
 			GetTag = moSettings.lTag
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Sub Initialize(ByVal oPicture As ZenveLor.IOTPicture, ByVal oGraphManager As ZenveLor.IOTGraphManager, ByVal oDP As ZenveLor.COTDPBase)
-		Dim a_szMessage As String = String.Empty
-		Dim YHTraceVar As Object
+		Dim sNativeInfo As String = String.Empty
+		Dim vDefaults As Object
 		Try
 			moDP = oDP
 			moPCD = oPicture
@@ -479,8 +479,8 @@ Public Class CDrawPitchfork
 			' A new drawing takes the stored defaults for its type, or else the palette alert
 			' color. It also records the data's timeframe and exchange for later date conversions.
 			If Not mbRealLine Then
-				If moPCD.GetDefaultSettings(moSettings.GraphType, YHTraceVar) Then
-					SetDefaultSettings(YHTraceVar)
+				If moPCD.GetDefaultSettings(moSettings.GraphType, vDefaults) Then
+					SetDefaultSettings(vDefaults)
 				Else
 					moSettings.nColor = moPCD.Palette(ZenveLor.enuPCDPalette.enuPalGraphAlert)
 				End If
@@ -507,13 +507,13 @@ Public Class CDrawPitchfork
 					mbRealLine = False
 				End If
 			End If
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
 	
 	Public Overrides Function MouseDown(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Try
 			mfOri_X = fOri_X
@@ -569,13 +569,13 @@ Public Class CDrawPitchfork
 			' change only for the left button.
 			MouseDown = (Not selResult = enuSelect.enuSelectNone)
 			Selected = Not selResult = enuSelect.enuSelectNone
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Function MouseMove(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Dim fNewX As Single
 		Dim fNewY As Single
@@ -626,13 +626,13 @@ Public Class CDrawPitchfork
 			' Saved so the next delta is measured from this position.
 			mfX = fNewX
 			mfY = fNewY
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Function MouseUp(ByVal nButton As ZenveLor.enuMouseButtons, ByVal nShift As ZenveLor.enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Try
 			If Not mbMouseIn Then Exit Function
@@ -663,30 +663,30 @@ Public Class CDrawPitchfork
 			If mfX1Orig <> mfX1 Or mfX2Orig <> mfX2 Or mfY1Orig <> mfY1 Or mfY2Orig <> mfY2 Or mfX3Orig <> mfX3 Or mfY3Orig <> mfY3 Then moPCD.GraphChange(Me)
 			
 			MouseUp = True
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides ReadOnly Property Name() As String
 		Get
-			Dim a_szMessage As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 			Try
 				Name = "CDrawPitchfork: " & CStr(If(moDP Is Nothing, "", moDP.Symbol))
-			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
 	End Property
 	
 	Public Overrides Property Selected() As Boolean
 		Get
-			Dim a_szMessage As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 			Try
 				' mbSelected drives handle drawing and IsEmpty.
 				Selected = mbSelected
-			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
 		Set(ByVal Value As Boolean)
@@ -701,7 +701,7 @@ Public Class CDrawPitchfork
 	End Property
 	
 	Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Dim bChanged As Boolean
 		
@@ -770,13 +770,13 @@ Public Class CDrawPitchfork
 			End Select
 			
 			If bChanged And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
 	
 	Public Overrides Sub SetSettings(ByVal oValue() As Byte)
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		Try
 			moSettings.LoadFromBinary(oValue)
 			
@@ -795,33 +795,33 @@ Public Class CDrawPitchfork
 					mfY3 = moSettings.fLowY
 				End If
 			End If
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
 	
 	Public Overrides Sub SetTag(ByVal oValue As Object)
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		Try
 			moSettings.lTag = CInt(oValue)
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
 	
 	Public Overrides ReadOnly Property Type() As ZenveLor.enuGraphType
 		Get
-			Dim a_szMessage As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 			Try
 				Type = ZenveLor.enuGraphType.enuGraphTypePitchFork
-			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
 	End Property
 	
 	Public Overrides Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Try
 			If moPCD Is Nothing Or moDP Is Nothing Then Exit Function
@@ -829,13 +829,13 @@ Public Class CDrawPitchfork
 			' Only lines count here, not handle boxes. The result tells the caller whether the
 			' point hit this drawing.
 			Delete = Not (DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) = enuSelect.enuSelectNone)
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		Try
 			Dim oForm As frmTrendLineSet
 			
@@ -846,27 +846,27 @@ Public Class CDrawPitchfork
 			oForm.ShowDialog()
 			DoSettings = oForm.SettingsChanged
 			oForm.Dispose()
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 	
 	Public Overrides ReadOnly Property IsEmpty() As Boolean
 		Get
-			Dim a_szMessage As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 			Try
 				' The drawing is empty only with data attached and while not selected. That means
 				' point 1 or 2 has X at or below 0, point 3 has X below 0, or any two points
 				' coincide.
 				IsEmpty = Not moDP Is Nothing And Not mbSelected And (mfX1 <= 0 Or mfX2 <= 0 Or mfX3 < 0 Or (mfX1 = mfX2 And mfY1 = mfY2) Or (mfX2 = mfX3 And mfY2 = mfY3) Or (mfX1 = mfX3 And mfY1 = mfY3))
-			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+			Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
 	End Property
 	
 	Public Overrides Function IsOutdated(ByVal oDP As ZenveLor.COTDPBase, ByVal dMinX As Date, ByVal dMaxX As Date, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single) As Boolean
-		Dim a_szMessage As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 		
 		Dim bP1InWindow As Boolean
 		Dim bP2InWindow As Boolean
@@ -963,8 +963,8 @@ Public Class CDrawPitchfork
 			End With
 			
 			Return False
-		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), a_szMessage)
-			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & a_szMessage, False)
+		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
 

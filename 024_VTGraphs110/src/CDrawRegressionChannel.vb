@@ -58,7 +58,7 @@ Public Class CDrawRegressionChannel
     Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, _
                               ByVal nStartRec As Integer, ByVal nEndRec As Integer)
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -126,17 +126,17 @@ Public Class CDrawRegressionChannel
             ' Restore style of PCD
             moPCD.DrawMode = nPCDDrawMode
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             ' The filter decides which exceptions are logged and swallowed, and the others
             ' propagate to the caller. A swallowed error leaves the return value at its default.
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -205,15 +205,15 @@ Public Class CDrawRegressionChannel
 
             End Select
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetSettings() As Byte()
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -239,21 +239,21 @@ Public Class CDrawRegressionChannel
 
             GetSettings = moSettings.WriteToBinary()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetTag() As Object
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             GetTag = moSettings.lTag
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -262,7 +262,7 @@ Public Class CDrawRegressionChannel
                                     ByVal oGraphManager As IOTGraphManager, _
                                     ByVal oDP As COTDPBase)
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -301,8 +301,8 @@ Public Class CDrawRegressionChannel
                 mbRealLine = False
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -310,7 +310,7 @@ Public Class CDrawRegressionChannel
     Public Overrides ReadOnly Property IsEmpty() As Boolean
         Get
 
-            Dim sESave As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
@@ -319,8 +319,8 @@ Public Class CDrawRegressionChannel
                 Return (moDP IsNot Nothing) And (Not mbSelected) And _
                        (mfX1 <= 0 Or mfX2 <= 0 Or (mfX1 = mfX2 And mfY1 = mfY2))
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -330,7 +330,7 @@ Public Class CDrawRegressionChannel
                                          ByVal fX1 As Single, ByVal fY1 As Single, _
                                          ByVal fX2 As Single, ByVal fY2 As Single) As Boolean
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -427,8 +427,8 @@ Public Class CDrawRegressionChannel
 
             Return False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -437,7 +437,7 @@ Public Class CDrawRegressionChannel
                                          ByVal fX As Single, ByVal fY As Single, _
                                          ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -489,8 +489,8 @@ Public Class CDrawRegressionChannel
             MouseDown = (nSel <> enuSelect.enuSelectNone)
             Selected = (nSel <> enuSelect.enuSelectNone)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -499,7 +499,7 @@ Public Class CDrawRegressionChannel
                                          ByVal fX As Single, ByVal fY As Single, _
                                          ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -546,8 +546,8 @@ Public Class CDrawRegressionChannel
             mfX = fUser_X
             mfY = fUser_Y
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -556,7 +556,7 @@ Public Class CDrawRegressionChannel
                                          ByVal fX As Single, ByVal fY As Single, _
                                          ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -587,8 +587,8 @@ Public Class CDrawRegressionChannel
 
             MouseUp = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -596,7 +596,7 @@ Public Class CDrawRegressionChannel
     Public Overrides ReadOnly Property Name() As String
         Get
 
-            Dim sESave As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
@@ -606,8 +606,8 @@ Public Class CDrawRegressionChannel
                 End If
                 Name = sName
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -616,14 +616,14 @@ Public Class CDrawRegressionChannel
     Public Overrides Property Selected() As Boolean
         Get
 
-            Dim sESave As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Selected = mbSelected
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -642,7 +642,7 @@ Public Class CDrawRegressionChannel
 
     Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -702,15 +702,15 @@ Public Class CDrawRegressionChannel
             ' effect on the next draw.
             If bChanged And (moPCD IsNot Nothing) Then moPCD.GraphChange(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Sub SetSettings(ByVal oValue() As Byte)
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -726,22 +726,22 @@ Public Class CDrawRegressionChannel
                 mfY2 = moSettings.fY2
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides Sub SetTag(ByVal oValue As Object)
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             moSettings.lTag = CInt(oValue)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -749,14 +749,14 @@ Public Class CDrawRegressionChannel
     Public Overrides ReadOnly Property Type() As enuGraphType
         Get
 
-            Dim sESave As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Type = enuGraphType.enuGraphTypeRegressionChannel
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -766,7 +766,7 @@ Public Class CDrawRegressionChannel
     Public Overrides Function Delete(ByVal fX As Single, ByVal fY As Single, _
                                       ByVal fOri_X As Single, ByVal fOri_Y As Single, _
                                       ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -777,8 +777,8 @@ Public Class CDrawRegressionChannel
             ' endpoint boxes alone.
             Delete = (DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) <> enuSelect.enuSelectNone)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -786,7 +786,7 @@ Public Class CDrawRegressionChannel
 
     Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
 
-        Dim sESave As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -799,8 +799,8 @@ Public Class CDrawRegressionChannel
             DoSettings = oSet.SettingsChanged
             oSet.Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sESave)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sESave, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

@@ -325,13 +325,13 @@ Public Class CDrawSignal
         Try
             If moPCD Is Nothing Or moDP Is Nothing Then Exit Function
 
-            Dim enumealSel As enuSelect
+            Dim nSelect As enuSelect
 
             'Check if signal was indeed selected
-            enumealSel = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False)
+            nSelect = DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False)
             ' Only reports whether the point hits the signal; the user geometry is unchanged and
             ' removal is left to the caller.
-            Delete = (enumealSel <> enuSelect.enuSelectNone)
+            Delete = (nSelect <> enuSelect.enuSelectNone)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -726,11 +726,11 @@ Public Class CDrawSignal
     ''' </summary>
     Private Function DoSelection(ByVal x As Single, ByVal y As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal bBoxes As Boolean) As enuSelect
         'If signal is inactive, then it is selected anywhere
-        Dim enumealSel As enuSelect
-        enumealSel = enuSelect.enuSelectNone
+        Dim nSelect As enuSelect
+        nSelect = enuSelect.enuSelectNone
         ' An unplaced signal reports a whole-object hit anywhere, so any press can place it.
         If Not mbRealSignal Then
-            enumealSel = enuSelect.enuSelectAll
+            nSelect = enuSelect.enuSelectAll
         Else
 
             'Get coordinates
@@ -738,16 +738,16 @@ Public Class CDrawSignal
 
             'Check whether any of the points are selected
             If bBoxes And System.Math.Abs(x - mfDevX1) <= 3 And System.Math.Abs(y - mfDevY1) <= 3 Then
-                enumealSel = enuSelect.enuSelectPoint1
+                nSelect = enuSelect.enuSelectPoint1
             ElseIf bBoxes And System.Math.Abs(x - mfDevX2) <= 3 And System.Math.Abs(y - mfDevY2) <= 3 Then
-                enumealSel = enuSelect.enuSelectPoint2
+                nSelect = enuSelect.enuSelectPoint2
             ElseIf bBoxes And System.Math.Abs(x - mfDevX3) <= 3 And System.Math.Abs(y - mfDevY3) <= 3 Then
-                enumealSel = enuSelect.enuSelectPoint3
+                nSelect = enuSelect.enuSelectPoint3
             ElseIf PointOnSegment(x, y, mfDevX1, mfDevY1, mfDevX2, mfDevY2, 4) Or PointOnSegment(x, y, mfDevX2, mfDevY2, mfDevX3, mfDevY3, 4) Or PointOnSegment(x, y, mfDevX3, mfDevY3, mfDevX1, mfDevY1, 4) Or PointInsideTriangle(x, y, mfDevX1, mfDevY1, mfDevX2, mfDevY2, mfDevX3, mfDevY3) Then
-                enumealSel = enuSelect.enuSelectAll
+                nSelect = enuSelect.enuSelectAll
             End If
         End If
-        Return enumealSel
+        Return nSelect
     End Function
 
     ''' <summary>
@@ -779,7 +779,7 @@ Public Class CDrawSignal
                 ' Only the low 24 colour bits are flipped; the high byte of the background palette
                 ' entry is kept. Example: &H00F0E0D0 becomes &H000F1F2F.
                 col = ((Not col) And &HFFFFFF) Or colTmp
-                GetLineColor = ColorTranslator.FromOle(CInt(col))
+                GetLineColor = ColorTranslator.FromOle(col)
         End Select
     End Function
 

@@ -74,7 +74,7 @@ Imports ZenveLor.enuGraphType
     ''' same place erases the image. The rest of the time it uses the copy pen.
     ''' </summary>
     Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Nothing is drawn without a picture, a data provider and at least one record.
             If (moPCD Is Nothing) Or (moDP Is Nothing) Then Exit Sub
@@ -120,8 +120,8 @@ Imports ZenveLor.enuGraphType
 
             moPCD.DrawMode = nOldDrawMode
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -133,7 +133,7 @@ Imports ZenveLor.enuGraphType
     End Function
 
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Select Case nPropId
                 Case enuTrendlineProp.enuLinePropStyle
@@ -179,13 +179,13 @@ Imports ZenveLor.enuGraphType
                 Case Else
                     GetProperties = 0
             End Select
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function GetSettings() As Byte()
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' An unplaced marker is not saved at all.
             If IsEmpty Then Return Nothing
@@ -199,17 +199,17 @@ Imports ZenveLor.enuGraphType
             End If
             moSettings.nRealLine = CByte(mbRealLine)
             GetSettings = moSettings.WriteToBinary
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function GetTag() As Object
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             GetTag = moSettings.lTag
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Imports ZenveLor.enuGraphType
     ''' the chart's current timeframe.
     ''' </summary>
     Public Overrides Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Dim vDefaultSettings As Object
         Try
             moDP = oDP
@@ -249,38 +249,38 @@ Imports ZenveLor.enuGraphType
                 moSettings.nCompression = moDP.Compression
                 moSettings.sTPExchange = moDP.TradePeriodPC.Exchange
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides ReadOnly Property IsEmpty() As Boolean
         Get
-            Dim cSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 ' True only when a data provider is attached, the marker is not selected, and the
                 ' bar offset is zero or negative. With no data provider it never reports empty.
                 IsEmpty = (Not moDP Is Nothing) And Not mbSelected And (mfX1 <= 0)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function IsOutdated(ByVal oDP As COTDPBase, ByVal dMinX As Date, ByVal dMaxX As Date, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' A target marker never goes out of date, whatever range is passed.
             IsOutdated = False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             mfOri_X = fOri_X
             mfOri_Y = fOri_Y
@@ -320,13 +320,13 @@ Imports ZenveLor.enuGraphType
 
             MouseDown = (nSelect <> enuSelect.enuSelectNone)
             Selected = (nSelect <> enuSelect.enuSelectNone)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If Not mbMouseIn Then Exit Function
             If (moPCD Is Nothing) Or (moDP Is Nothing) Then Exit Function
@@ -351,13 +351,13 @@ Imports ZenveLor.enuGraphType
             ' Any other selection only tracks the pointer and leaves the position unchanged.
             mfX = dX
             mfY = fY2
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If Not mbMouseIn Then Exit Function
             If (moPCD Is Nothing) Or (moDP Is Nothing) Then Exit Function
@@ -378,30 +378,30 @@ Imports ZenveLor.enuGraphType
             If (mfX1Orig <> mfX1) Or (mfY1Orig <> mfY1) Then moPCD.GraphChange(Me)
 
             MouseUp = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim cSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Name = "CDrawTarget: "
                 If Not moDP Is Nothing Then Name = Name & moDP.Symbol
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Property Selected() As Boolean
         Get
-            Dim cSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Selected = mbSelected
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal Value As Boolean)
@@ -414,7 +414,7 @@ Imports ZenveLor.enuGraphType
     End Property
 
     Public Overrides Sub SetProperties(ByVal nPropId As Short, ByVal Value As Object)
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Dim bForceChange As Boolean
         Try
 
@@ -455,13 +455,13 @@ Imports ZenveLor.enuGraphType
 
             If (bForceChange) And (Not moPCD Is Nothing) Then moPCD.GraphChange(Me)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides Sub SetSettings(ByVal oValue() As Byte)
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Call moSettings.LoadFromBinary(oValue)
             ' The position is restored here only when a data provider is already attached and both
@@ -472,45 +472,45 @@ Imports ZenveLor.enuGraphType
                 mfX1 = ConvertDateToTBO(moSettings.dX1, moDP, moSettings.bShowAcrossTimeframes, moSettings.nPeriod, moSettings.nCompression)
                 mfY1 = moSettings.fY1
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides Sub SetTag(ByVal oValue As Object)
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moSettings.lTag = oValue
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides ReadOnly Property Type() As enuGraphType
         Get
-            Dim cSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return enuGraphType.enuGraphTypeTarget
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If (moPCD Is Nothing) Or (moDP Is Nothing) Then Exit Function
             ' With bBoxes False the centre box is not tested, so only a hit on the arms or the
             ' circle counts for deletion.
             Delete = (DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) <> enuSelect.enuSelectNone)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
-        Dim cSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' The trend line settings dialog is reused with a different title. The result reports
             ' whether the user changed anything.
@@ -520,8 +520,8 @@ Imports ZenveLor.enuGraphType
             oDlg.ShowDialog()
             DoSettings = oDlg.SettingsChanged
             oDlg.Dispose()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), cSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & cSource, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 #End Region

@@ -75,7 +75,7 @@ Public Class CDrawTrendline
 #Region " Common "
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim sTmp As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Dim sName As String = "CDrawTrendLine: "
@@ -85,9 +85,9 @@ Public Class CDrawTrendline
 
                 Name = sName
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description,
-                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
             End Try
         End Get
@@ -98,7 +98,7 @@ Public Class CDrawTrendline
     ''' provider is attached. Unknown IDs return 0.
     ''' </summary>
     Public Overrides Function GetProperties(ByVal nPropId As Short) As Object
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             'Note: called to retrieve properties
@@ -147,15 +147,15 @@ Public Class CDrawTrendline
                     GetProperties = 0
             End Select
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Sub SetProperties(ByVal nPropID As Short, ByVal Value As Object)
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim bUpdateGraph As Boolean
@@ -208,52 +208,52 @@ Public Class CDrawTrendline
 
             If bUpdateGraph And Not moPCD Is Nothing Then moPCD.GraphChange(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Sub
 
     Public Overrides Function GetTag() As Object
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             'Note: Called to get the graph's public tag
             GetTag = moSettings.lTag
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Sub SetTag(ByVal Value As Object)
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             'Note: called to set a public tag in the graph
             moSettings.lTag = CInt(Value)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Sub
 
     Public Overrides ReadOnly Property Type() As enuGraphType
         Get
-            Dim sTmp As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 'Note: The Type property specifies the type of the graph
                 Type = moSettings.GraphType
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description,
-                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
             End Try
         End Get
@@ -264,15 +264,15 @@ Public Class CDrawTrendline
     ''' </summary>
     Public Overrides Property Selected() As Boolean
         Get
-            Dim sTmp As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 'Note: Get the selection state of the graph
                 Selected = mbSelected
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description,
-                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
             End Try
         End Get
@@ -295,7 +295,7 @@ Public Class CDrawTrendline
     End Property
 
     Public Overrides Function GetSettings() As Byte()
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' An empty line returns Nothing, so it is not saved.
@@ -322,15 +322,15 @@ Public Class CDrawTrendline
 
             GetSettings = moSettings.WriteToBinary
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Sub SetSettings(ByVal Value As Byte())
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             moSettings.LoadFromBinary(Value)
@@ -346,9 +346,9 @@ Public Class CDrawTrendline
                 mfY2 = moSettings.fY2
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Sub
@@ -360,7 +360,7 @@ Public Class CDrawTrendline
     ''' </summary>
     Public Overrides ReadOnly Property IsEmpty() As Boolean
         Get
-            Dim sTmp As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Dim bSameTimeframe As Boolean = False
@@ -378,9 +378,9 @@ Public Class CDrawTrendline
 
                 IsEmpty = (Not moDP Is Nothing And Not mbSelected And (mfX1 <= 0 Or mfX2 <= 0 Or (Not bSameTimeframe And mfX1 = mfX2 And mfY1 = mfY2)))
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description,
-                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                         ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
             End Try
         End Get
@@ -394,7 +394,7 @@ Public Class CDrawTrendline
     ''' stored dates.
     ''' </summary>
     Public Overrides Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As COTDPBase)
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim vDefSettings As Object
@@ -436,9 +436,9 @@ Public Class CDrawTrendline
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Sub
@@ -448,16 +448,16 @@ Public Class CDrawTrendline
     ''' always reports a hit.
     ''' </summary>
     Public Overrides Function Delete(ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If moPCD Is Nothing Or moDP Is Nothing Then Exit Function
 
             Delete = (DoSelection(fX, fY, fOri_X, fOri_Y, fWidth, fHeight, False) <> enuSelect.enuSelectNone)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
@@ -467,7 +467,7 @@ Public Class CDrawTrendline
     ''' but the line and the alert marker are not.
     ''' </summary>
     Public Overrides Sub Draw(ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim fTX1 As Single
@@ -523,15 +523,15 @@ Public Class CDrawTrendline
             ' set above.
             moPCD.DrawMode = nDrawMode
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Sub
 
     Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim nSelect As enuSelect
@@ -590,15 +590,15 @@ Public Class CDrawTrendline
 
             Selected = (nSelect <> enuSelect.enuSelectNone)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim bMagnet As Boolean
@@ -649,15 +649,15 @@ Public Class CDrawTrendline
             mfX = fUserX
             mfY = fUserY
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
 
     Public Overrides Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If Not mbMouseIn Or moPCD Is Nothing Or moDP Is Nothing Then Exit Function
@@ -680,9 +680,9 @@ Public Class CDrawTrendline
 
             MouseUp = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
@@ -691,7 +691,7 @@ Public Class CDrawTrendline
     ''' Shows the dialog modally and returns its own SettingsChanged flag.
     ''' </summary>
     Public Overrides Function DoSettings(ByVal oParent As Object) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim frmTemp As New frmTrendLineSet
@@ -705,9 +705,9 @@ Public Class CDrawTrendline
             DoSettings = frmTemp.SettingsChanged
             frmTemp.Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
@@ -718,7 +718,7 @@ Public Class CDrawTrendline
     ''' crossing points.
     ''' </summary>
     Public Overrides Function IsOutdated(ByVal oDP As COTDPBase, ByVal dMinX As Date, ByVal dMaxX As Date, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single) As Boolean
-        Dim sTmp As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim bP1InRect As Boolean
@@ -822,9 +822,9 @@ Public Class CDrawTrendline
 
             IsOutdated = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
         End Try
     End Function
@@ -971,14 +971,14 @@ Public Class CDrawTrendline
 #Region " Trend Line - Specific Methods  "
     Public Property Template As String
         Get
-            Dim sTmp As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Template = moSettings.sTemplate
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTmp)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description,
-                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTmp, False)
+                                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
 
             End Try
         End Get

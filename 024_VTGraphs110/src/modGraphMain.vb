@@ -15,11 +15,11 @@ Module modGraphMain
     Friend Const PROJECT_NAME As String = "Graph Library"
 
     Public Sub Main()
-        Dim n As String = "" 'VT-30208
+        Dim sNativeInfo As String = ""
         Try
-        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, n)         'VT-30208
+        Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, _
-                ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & n, True)
+                ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
 
