@@ -19,7 +19,7 @@ Public Class CPatternCandleEL
     End Sub
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' Box size and reversal size must both be above zero. A zero or negative value in
@@ -32,60 +32,60 @@ Public Class CPatternCandleEL
             sErrorDescription = "Not all parameters are set!"
             Return False
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             ' After logging, nothing is returned, so the function yields False. An error then
             ' reads as invalid parameters, and sErrorDescription is left as the caller passed
             ' it.
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Default Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
         Get
-            Dim sPatternCode As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 Return GetDescription(sKey)
 
-            Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-                modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+            Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function PatternDescriptionFromCode(ByVal sCode As String) As String
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' The same text is returned for every code.
             Return "Dummy Description"
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function GetAllPatternCodes() As String()
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             'New String() is a way for you to return any number of manual signal codes
             Return New String() {"All"}
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function GetPatternCodeFromKey(ByVal sKey As String) As String
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' The key is used directly as the pattern code.
             Return sKey
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -103,7 +103,7 @@ Public Class CPatternCandleEL
         'when they're met. This is used when the threat level is not acceptable
         'and other signal are considered to see wich recommendation is generated
 
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim patternData() As TypePatternData 'The dates, index, direction of verified (completed) patterns
@@ -197,8 +197,8 @@ Public Class CPatternCandleEL
             ' calls assigns it.
             FindPatterns = patternResult
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -212,7 +212,7 @@ Public Class CPatternCandleEL
         'when they're met. This is used when the threat level is not acceptable
         'and other signal are considered to see wich recommendation is generated
 
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim patternData() As TypePatternData
@@ -293,8 +293,8 @@ Public Class CPatternCandleEL
             ' FindPatterns returns.
             FindAllPatterns = patternData
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -303,7 +303,7 @@ Public Class CPatternCandleEL
     ''' data.
     ''' </summary>
     Public Overrides Sub PlotAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -334,8 +334,8 @@ Public Class CPatternCandleEL
                     oPlot.PlotPriceEngulfRect(.nStartRec, .nEndRec, dblHi, dblLo, manLineColor(nColor), manLineStyle(nColor), manLineWidth(nColor))
                 End With
             Next
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -343,7 +343,7 @@ Public Class CPatternCandleEL
     ''' Draws a single pattern rectangle over the range the caller gives.
     ''' </summary>
     Public Overrides Sub PlotSpecificPattern(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal tResult As TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim dblHi As Single
@@ -363,22 +363,22 @@ Public Class CPatternCandleEL
             ' nStartRec to nEndRec passed in, not any range held in tResult.
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, dblHi, dblLo, manLineColor(nColor), manLineStyle(nColor), manLineWidth(nColor))
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
-            Dim sPatternCode As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 ' No parameter can be edited, whatever the index.
                 Return False
 
-            Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-                modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+            Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -391,14 +391,14 @@ Public Class CPatternCandleEL
     ''' <param name="oIndicators">the business container's indicator library</param>
     ''' <param name="nIndex">specifies how many instance of the same signal are in the system</param>
     Public Overrides Function CalculateSystemMeasurements(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal nIndex As Integer) As Single()
-        Dim sPatternCode As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' This agent supplies no system measures; callers get Nothing.
             CalculateSystemMeasurements = Nothing
 
-        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPatternCode)
-            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPatternCode, False)
+        Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 

@@ -26,7 +26,7 @@ Public Class CPatternCandleHAM
     ''' <returns>True if valid</returns>
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sKey As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -44,12 +44,12 @@ Public Class CPatternCandleHAM
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             ' After logging, the function returns its default value, False, and leaves
             ' sErrorDescription unchanged. This also happens when mafParamValue has fewer than two
             ' elements.
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -386,16 +386,16 @@ Public Class CPatternCandleHAM
 
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
-            Dim sKey As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 ' Every parameter is reported as not editable, whatever the index.
                 Return False
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
         End Get

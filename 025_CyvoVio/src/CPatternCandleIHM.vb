@@ -22,7 +22,7 @@ Public Class CPatternCandleIHM
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         'For this pattern all parameters must be positive
         Const PROCEDURE_NAME As String = "ValidParameters"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Both values feed the point-and-figure specs in FindPatterns and FindAllPatterns.
             ' After a caught exception the function returns False and sErrorDescription is left
@@ -33,10 +33,10 @@ Public Class CPatternCandleIHM
                 sErrorDescription = "Not all parameters are set!"
                 ValidParameters = False
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             ' Only exceptions accepted by FilterNativeException are caught and logged; any other
             ' exception propagates to the caller.
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -50,36 +50,36 @@ Public Class CPatternCandleIHM
             'Output : Pattern Description
             '**********************************************************************************************************************
             Const PROCEDURE_NAME As String = "PatternDescription"
-            Dim sLastInternalProcName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(sKey)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function PatternDescriptionFromCode(ByVal sCode As String) As String
         Const PROCEDURE_NAME As String = "PatternDescriptionFromCode"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' The same text is returned for every code; sCode is not read.
             Return "Dummy Description"
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function GetAllPatternCodes() As String()
         Const PROCEDURE_NAME As String = "GetAllPatternCodes"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' A one-element array: this pattern exposes the single code "All".
             Dim paPatternCodes(0) As String
             paPatternCodes(0) = "All"
             Return paPatternCodes
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -89,12 +89,12 @@ Public Class CPatternCandleIHM
         'Output : Pattern Code
         '**********************************************************************************************************************
         Const PROCEDURE_NAME As String = "GetPatternCodeFromKey"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' For this pattern the code is the key itself.
             Return sKey
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     '***************************************************************************************************************************************
@@ -107,7 +107,7 @@ Public Class CPatternCandleIHM
         'output	this pattern finds if there are patterns found between these ranges
         '**********************************************************************************************************************
         Const PROCEDURE_NAME As String = "FindPatterns"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Four specs, indices 0 to 3: a fixed 2, the first parameter, the second parameter
             ' rounded to an integer, and the number of bars to run.
@@ -172,8 +172,8 @@ Public Class CPatternCandleIHM
             ' Nothing unless one of the pattern calls assigned the array; also Nothing after a
             ' caught exception, since the function then ends without a Return.
             Return tPatternResults
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -183,7 +183,7 @@ Public Class CPatternCandleIHM
     ''' </summary>
     Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
         Const PROCEDURE_NAME As String = "FindAllPatterns"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim afSpecs(3) As Single
             Dim oPFDP As COTDPBase
@@ -239,8 +239,8 @@ Public Class CPatternCandleIHM
                 End If
             Next
             Return tPatternData
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -252,7 +252,7 @@ Public Class CPatternCandleIHM
         'Output:    Method of short patterns finds all patterns on the current DP and draws the patterns on the current DP
         '*************************************************************************************************************************
         Const PROCEDURE_NAME As String = "PlotAllPatterns"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             'Collect the parameters
             If oDP Is Nothing Then Exit Sub
@@ -281,8 +281,8 @@ Public Class CPatternCandleIHM
                 End With
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -294,7 +294,7 @@ Public Class CPatternCandleIHM
         'Output:    Method determines the direction of the pattern and plots the pattern with appropriate color
         '*************************************************************************************************************************
         Const PROCEDURE_NAME As String = "PlotSpecificPattern"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             'Collect the parameters
             If oDP Is Nothing Then Exit Sub
@@ -312,8 +312,8 @@ Public Class CPatternCandleIHM
             ' uses index 0 for them.
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, fHigh, fLow, manLineColor(i), manLineStyle(i), manLineWidth(i))
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
     '************************************************************************************************************************
@@ -322,12 +322,12 @@ Public Class CPatternCandleIHM
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
             Const PROCEDURE_NAME As String = "ParameterEditable"
-            Dim sLastInternalProcName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 ' No parameter of this pattern is editable, whatever nIndex is.
                 Return False
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -340,12 +340,12 @@ Public Class CPatternCandleIHM
         '           nIndex              - Index of CPatternBase Object
         '**************************************************************************************************************************
         Const PROCEDURE_NAME As String = "CalculateSystemMeasurements"
-        Dim sLastInternalProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Returns Nothing for every input, so callers get no measurements from this pattern.
             Return Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sLastInternalProcName)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastInternalProcName, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 

@@ -21,7 +21,7 @@ Public Class CPatternCandlePL
 
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         ' If an exception passes the FilterNativeException filter, it is logged and the function
         ' returns the Boolean default, False. The other members follow the same pattern and return
@@ -36,41 +36,41 @@ Public Class CPatternCandlePL
                 ValidParameters = False
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
     Default Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
         Get
-            Dim sSourceInfo As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 ' The lookup is delegated to GetDescription with the key unchanged.
                 PatternDescription = GetDescription(sKey)
 
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
     End Property
     Public Overrides Function PatternDescriptionFromCode(ByVal sCode As String) As String
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Every code yields the same fixed text, and sCode is not consulted.
             PatternDescriptionFromCode = "Dummy Description"
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
     Public Overrides Function GetAllPatternCodes() As String()
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' A one-element array, so "All" is the only code reported.
@@ -79,15 +79,15 @@ Public Class CPatternCandlePL
 
             GetAllPatternCodes = sCodeArray
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetPatternCodeFromKey(ByVal sKey As String) As String
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             '****************************************************************
@@ -103,8 +103,8 @@ Public Class CPatternCandlePL
 
             GetPatternCodeFromKey = sKey
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -120,7 +120,7 @@ Public Class CPatternCandlePL
                                           ByVal nStartRec As Integer, _
                                           ByVal nEndRec As Integer) As TypePatternResult()
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim anParams(3) As Single
@@ -273,8 +273,8 @@ Public Class CPatternCandlePL
             ' Any results must be returned in ascending start and end bar order
             FindPatterns = atPattern
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -284,7 +284,7 @@ Public Class CPatternCandlePL
     Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, _
                                               ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim anParams(3) As Single
@@ -430,8 +430,8 @@ Public Class CPatternCandlePL
             ' Any results must be returned in ascending start and end bar order
             FindAllPatterns = aoAllPattern
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -439,7 +439,7 @@ Public Class CPatternCandlePL
                                          ByVal oIndicatorLib As CIndicatorLibBase, _
                                          ByVal oPlot As CSystemPlotBase)
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If oDP Is Nothing Then Exit Sub
@@ -471,8 +471,8 @@ Public Class CPatternCandlePL
 
             Next nPatternResult
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -483,7 +483,7 @@ Public Class CPatternCandlePL
                                              ByVal nStartRec As Integer, _
                                              ByVal nEndRec As Integer)
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If oDP Is Nothing Then Exit Sub
@@ -510,8 +510,8 @@ Public Class CPatternCandlePL
             GetExtremes(oDP, nStartRec, nEndRec, dLower, dUpper, nLowerBar, nUpperBar)
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, dUpper, dLower, manLineColor(nLineStyleDirection), manLineStyle(nLineStyleDirection), manLineWidth(nLineStyleDirection))
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -520,7 +520,7 @@ Public Class CPatternCandlePL
     ''' </summary>
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
-            Dim sSourceInfo As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 '****************************************************************
@@ -530,8 +530,8 @@ Public Class CPatternCandlePL
 
                 ParameterEditable = False
 
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
         End Get
@@ -546,15 +546,15 @@ Public Class CPatternCandlePL
                                                           ByVal oIndicators As CIndicatorLibBase, _
                                                           ByVal nIndex As Integer) As Single()
 
-        Dim sSourceInfo As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             '  Return an array of one element per measurement parameter
             '  required by the signal
             CalculateSystemMeasurements = Nothing
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSourceInfo)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSourceInfo, False)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

@@ -81,11 +81,9 @@ End Try
         Get
             Const sPROCEDURE As String = "Descrition()"
             Dim sENHANCED_STACKTRACE As String = String.Empty
-            Dim sDesc As String = String.Empty
             
     Try
-        sDesc = GetDescription(sKey)
-        Return sDesc
+        Return GetDescription(sKey)
     Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sENHANCED_STACKTRACE)
         LogError(exc, Err.Number, Err.Description, String.Concat(exc.StackTrace, ControlChars.NewLine, ControlChars.NewLine, "NATIVE EXCEPTION INFO/STACK:", ControlChars.NewLine, sENHANCED_STACKTRACE), False)
     End Try

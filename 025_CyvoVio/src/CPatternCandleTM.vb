@@ -18,7 +18,7 @@ Public Class CPatternCandleTM
 
 	Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 		Const sPROC As String = "CPatternCandleTM.ValidParameters"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -34,10 +34,10 @@ Public Class CPatternCandleTM
 				Return False
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 			' When the filter returns False the exception is not caught here and goes to the
 			' caller. After logging, execution falls out of the function, so it returns False.
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
@@ -45,14 +45,14 @@ Public Class CPatternCandleTM
 	Default Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
 		Get
 			Const sPROC As String = "CPatternCandleTM.PatternDescription"
-			Dim sERROR_RET As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 
 			Try
 
 				Return GetDescription(sKey)
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 
 		End Get
@@ -60,44 +60,44 @@ Public Class CPatternCandleTM
 
 	Public Overrides Function PatternDescriptionFromCode(ByVal sCode As String) As String
 		Const sPROC As String = "CPatternCandleTM.PatternDescriptionFromCode"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
 			Return "Dummy Description"
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
 
 	Public Overrides Function GetAllPatternCodes() As String()
 		Const sPROC As String = "CPatternCandleTM.PatternDescription"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
 			' Every instance reports the single code "All".
 			Return New String() {"All"} 'So far, there is just one possible code for all instances of these classes
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
 
 	Public Overrides Function GetPatternCodeFromKey(ByVal sKey As String) As String
 		Const sPROC As String = "CPatternCandleTM.GetPatternCodeFromKey"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
 			' The key itself serves as the pattern code.
 			Return sKey
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
@@ -108,7 +108,7 @@ Public Class CPatternCandleTM
 	Public Overrides Function FindPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, _
 	ByVal atPrevResults() As TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer) As TypePatternResult()
 		Const sPROC As String = "CPatternCandleTM.FindPatterns"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -194,9 +194,9 @@ Public Class CPatternCandleTM
 			' list filled by the same calls.
 			Return atResults
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 			' After logging, the function returns Nothing, the same as when no data is found.
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
@@ -206,7 +206,7 @@ Public Class CPatternCandleTM
 	''' </summary>
 	Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
 		Const sPROC As String = "CPatternCandleTM.FindAllPatterns"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -279,15 +279,15 @@ Public Class CPatternCandleTM
 
 			Return atPatternData
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function
 
 	Public Overrides Sub PlotAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 		Const sPROC As String = "CPatternCandleTM.PlotAllPatterns"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -315,15 +315,15 @@ Public Class CPatternCandleTM
 			Next nPatternIndex
 
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Sub
 	Public Overrides Sub PlotSpecificPattern(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, _
 	ByVal oPlot As CSystemPlotBase, ByVal tResult As CPatternBase.TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
 		Const sPROC As String = "CPatternCandleTM.PlotSpecificPattern"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -339,8 +339,8 @@ Public Class CPatternCandleTM
 			oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, nLow, nHigh, _
 			manLineColor(nDirectionIndex), manLineStyle(nDirectionIndex), manLineWidth(nDirectionIndex))
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Sub
@@ -349,15 +349,15 @@ Public Class CPatternCandleTM
 	Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
 		Get
 			Const sPROC As String = "CPatternCandleTM.ParameterEditable"
-			Dim sERROR_RET As String = String.Empty
+			Dim sNativeInfo As String = String.Empty
 
 			Try
 
 				' Returns False for every index.
 				Return False
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 
 		End Get
@@ -365,15 +365,15 @@ Public Class CPatternCandleTM
 
 	Public Overrides Function CalculateSystemMeasurements(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal nIndex As Integer) As Single()
 		Const sPROC As String = "CPatternCandleTM.CalculateSystemMeasurements"
-		Dim sERROR_RET As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
 			' This pattern supplies no system measurements, so callers always get Nothing.
 			Return Nothing
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sERROR_RET)
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_RET, False)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
 	End Function

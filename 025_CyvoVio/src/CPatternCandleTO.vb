@@ -24,7 +24,7 @@ Public Class CPatternCandleTO
     ''' </summary>
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If mafParamValue(0) > 0 And mafParamValue(1) > 0 Then
@@ -33,10 +33,10 @@ Public Class CPatternCandleTO
                 sErrorDescription = "Not all parameters are set!"
                 ValidParameters = False
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             ' On a logged exception the function returns its default of False and leaves
             ' sErrorDescription unchanged.
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -44,12 +44,12 @@ Public Class CPatternCandleTO
 
     Default Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
         Get
-            Dim sERROR_LOCATION As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Return GetDescription(sKey)
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -57,38 +57,38 @@ Public Class CPatternCandleTO
     'NOTE: WE DON'T HAVE MULTIPLE SIGNALS FOR THIS PATTERN
     Public Overrides Function PatternDescriptionFromCode(ByVal sCode As String) As String
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Every code maps to the same text, so sCode is not inspected.
             Return "Dummy Description"
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     Public Overrides Function GetAllPatternCodes() As String()
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' This pattern reports a single code, "All", covering both directions.
             Dim asCodes(0) As String
             asCodes(0) = "All"
             GetAllPatternCodes = asCodes
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
 
     Public Overrides Function GetPatternCodeFromKey(ByVal sKey As String) As String
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Keys and codes are the same string for this pattern.
             GetPatternCodeFromKey = sKey
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -99,7 +99,7 @@ Public Class CPatternCandleTO
     ''' </summary>
     Public Overrides Function FindPatterns(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicatorLib As ZenveLor.CIndicatorLibBase, ByVal atPrevResults() As ZenveLor.CPatternBase.TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer) As ZenveLor.CPatternBase.TypePatternResult()
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim aasPatternStarts()() As Single
@@ -187,8 +187,8 @@ Public Class CPatternCandleTO
             ' The range search returns the TypePatternResult list, while FindAllPatterns returns
             ' the TypePatternData list filled by the same calls.
             FindPatterns = atTempResults
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -198,7 +198,7 @@ Public Class CPatternCandleTO
     ''' </summary>
     Public Overrides Function FindAllPatterns(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicatorLib As ZenveLor.CIndicatorLibBase) As ZenveLor.CPatternBase.TypePatternData()
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim aasPatternStarts()() As Single
@@ -270,8 +270,8 @@ Public Class CPatternCandleTO
 
             ' This stays Nothing when no bar produced a pattern.
             FindAllPatterns = atResults
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -281,7 +281,7 @@ Public Class CPatternCandleTO
     ''' </summary>
     Public Overrides Sub PlotAllPatterns(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicatorLib As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase)
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Dim atAllPatterns() As ZenveLor.CPatternBase.TypePatternData
         Dim nSignal As Integer
         Dim sngMin As Single
@@ -316,8 +316,8 @@ Public Class CPatternCandleTO
                 oPlot.PlotPriceEngulfRect(atAllPatterns(i).nStartRec, atAllPatterns(i).nEndRec, sngMin, sngMax, manLineColor(nSignal), manLineStyle(nSignal), manLineWidth(nSignal))
 
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -328,7 +328,7 @@ Public Class CPatternCandleTO
     ''' </summary>
     Public Overrides Sub PlotSpecificPattern(ByVal oDP As ZenveLor.CNSDPBase, ByVal oIndicatorLib As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase, ByVal tResult As ZenveLor.CPatternBase.TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer)
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Dim nSignal As Integer
         Dim sngMin As Single
         Dim sngMax As Single
@@ -348,34 +348,34 @@ Public Class CPatternCandleTO
 
             'plot the pattern
             oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, sngMin, sngMax, manLineColor(nSignal), manLineStyle(nSignal), manLineWidth(nSignal))
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
-            Dim sERROR_LOCATION As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 ' No parameter of this pattern can be edited, whatever nIndex is.
                 ParameterEditable = False
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function CalculateSystemMeasurements(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal nIndex As Integer) As Single()
 
-        Dim sERROR_LOCATION As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' This pattern supplies no system measurements.
             CalculateSystemMeasurements = Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sERROR_LOCATION)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sERROR_LOCATION, False)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

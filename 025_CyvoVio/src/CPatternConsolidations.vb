@@ -338,7 +338,6 @@ Public Class CPatternConsolidations
     Public Overrides Function FindPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal atResults() As TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer) As TypePatternResult()
         Dim sNativeInfo As String = String.Empty
         Try
-            Dim aResults() As TypePatternResult
             Dim slPatternData As New SortedList, slFormingData As New SortedList
 
             ' Series with four records or fewer give no result.
@@ -348,9 +347,8 @@ Public Class CPatternConsolidations
             mfLSFitR2 = mafParamValue(enuPARMS.enuParmR2)
 
             RunPatterns(nStartRec, nEndRec, oDP, oIndicatorLib, Nothing, atResults, slPatternData, slFormingData)
-            aResults = modCommonPattern.GetResults(slPatternData)
 
-            Return aResults
+            Return modCommonPattern.GetResults(slPatternData)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -359,15 +357,13 @@ Public Class CPatternConsolidations
     Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
         Dim sNativeInfo As String = String.Empty
         Try
-            Dim atData() As TypePatternData
             Dim slPatternData As New SortedList, slFormingData As New SortedList
 
             If oDP.NumRec <= 4 Then Return Nothing
 
             RunPatterns(0, oDP.NumRec - 1, oDP, oIndicatorLib, Nothing, Nothing, slPatternData, slFormingData)
-            atData = modCommonPattern.GetData(slPatternData)
 
-            Return atData
+            Return modCommonPattern.GetData(slPatternData)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -1307,10 +1303,7 @@ Public Class CPatternConsolidations
     End Function
 
     Private Shared Function AvgValue(ByVal oUpperTL As CTrendline, ByVal oLowerTL As CTrendline, ByVal nNdx As Integer) As Single
-        Dim fAPin As Single
-
-        fAPin = (oUpperTL(nNdx) + oLowerTL(nNdx)) / 2
-        Return fAPin
+        Return (oUpperTL(nNdx) + oLowerTL(nNdx)) / 2
     End Function
 
     ''' <summary>

@@ -43,7 +43,7 @@ Public Class CPatternGap
     ''' </summary>
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' Only parameters 0 to 7 must be positive; 8 (gap type, where 0 means All), 9 and 10
@@ -56,8 +56,8 @@ Public Class CPatternGap
                 sErrorDescription = "Not all parameters are set!"
                 ValidParameters = False
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function
@@ -68,13 +68,13 @@ Public Class CPatternGap
     Default Public Overrides ReadOnly Property PatternDescription(ByVal sKey As String) As String
         Get
 
-            Dim sProcName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 PatternDescription = GetDescription(sKey)
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -86,13 +86,13 @@ Public Class CPatternGap
     ''' </summary>
     Public Overrides Function PatternDescriptionFromCode(sCode As String) As String
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             PatternDescriptionFromCode = "Dummy Description"
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -105,7 +105,7 @@ Public Class CPatternGap
     ''' </summary>
     Public Overrides Function GetAllPatternCodes() As String()
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' A single code, "All", stands for every gap type.
@@ -113,8 +113,8 @@ Public Class CPatternGap
             afCodes(0) = "All"
             Return afCodes
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -126,14 +126,14 @@ Public Class CPatternGap
     ''' <param name="sKey">The pattern for which the code is needed</param>
     Public Overrides Function GetPatternCodeFromKey(ByVal sKey As String) As String
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' The key is used unchanged as its code.
             Return sKey
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -144,7 +144,7 @@ Public Class CPatternGap
     Public Overloads ReadOnly Property NumUserParms() As Integer
         Get
 
-            Dim sProcName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Dim n As Integer
 
             Try
@@ -156,8 +156,8 @@ Public Class CPatternGap
                     If mabParmIsEditable(n) Then NumUserParms = NumUserParms + 1
                 Next n
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -176,7 +176,7 @@ Public Class CPatternGap
                               ByVal atPrevResults() As TypePatternResult, _
                               ByVal nStartRec As Integer, ByVal nEndRec As Integer) As TypePatternResult()
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim nCurrentPattern As Integer
@@ -257,8 +257,8 @@ Public Class CPatternGap
 
             Return atResults
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -270,7 +270,7 @@ Public Class CPatternGap
     Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
 
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim nCurrentPattern As Integer
@@ -333,8 +333,8 @@ Public Class CPatternGap
 
             Return atFound
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -344,7 +344,7 @@ Public Class CPatternGap
     '''       Plots ALL occurances of the pattern on the chart
     ''' </summary>
     Public Overrides Sub PlotAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nRec As Integer, nDirection As Integer
         Dim fHighest As Single, fLowest As Single
@@ -381,8 +381,8 @@ Public Class CPatternGap
 
                 End With
             Next nRec
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -395,7 +395,7 @@ Public Class CPatternGap
                                              ByVal tResult As TypePatternResult, _
                                              ByVal nStartRec As Integer, ByVal nEndRec As Integer)
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nDirection As Integer
         Dim fHighest As Single, fLowest As Single
@@ -417,8 +417,8 @@ Public Class CPatternGap
                                                manLineWidth(nDirection))
             End With
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -434,7 +434,7 @@ Public Class CPatternGap
                            ByVal fGap As Single, _
                            ByVal anBarsSinceRev() As Integer, ByVal anDir() As enuDirection, ByVal anNumBoxes() As Integer) As Boolean
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim bPatternAdded As Boolean
         Dim nCount As Integer, sName As String
@@ -599,8 +599,8 @@ Public Class CPatternGap
             End If
             Return bPatternAdded
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -684,7 +684,7 @@ Public Class CPatternGap
     Public Overrides ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
 
-            Dim sProcName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
@@ -695,8 +695,8 @@ Public Class CPatternGap
                     ParameterEditable = mabParmIsEditable(nIndex)
                 End If
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -706,13 +706,13 @@ Public Class CPatternGap
     Public Overrides Function CalculateSystemMeasurements(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                                                  ByVal oIndicators As CIndicatorLibBase, ByVal nIndex As Integer) As Single()
 
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             CalculateSystemMeasurements = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 

@@ -355,12 +355,12 @@ Public Class CPatternSaucer
                 With ptPatterns(i)
                     GetExtremes(oDP, .nStartRec, .nEndRec, sPrice2, sPrice1, nMaxIndex2, nMaxIndex1)
                     ReDim anXCoord(2)
-                    anXCoord(0) = CInt(.nStartRec)
+                    anXCoord(0) = .nStartRec
                     ' The midpoint is a floating division, and CInt rounds half to even, so
                     ' records 10 and 15 give 12. The Low index below rounds the same way, which
                     ' keeps the point on the line.
                     anXCoord(1) = CInt((.nStartRec + .nEndRec) / 2)
-                    anXCoord(2) = CInt(.nEndRec)
+                    anXCoord(2) = .nEndRec
                     ReDim afYCoord(2)
                     afYCoord(0) = oDP.Low(.nStartRec)
                     afYCoord(1) = oDP.Low((.nStartRec + .nEndRec) / 2)

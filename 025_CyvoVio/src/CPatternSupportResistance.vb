@@ -182,7 +182,6 @@ Public Class CPatternSupportResistance
     Public Overrides Function FindAllPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase) As TypePatternData()
         Dim sDebugInfo As String = String.Empty
         Try
-            Dim atPDS() As TypePatternData
 
             Dim slPatternData As New SortedList
             Dim slForming1 As New SortedList
@@ -194,8 +193,7 @@ Public Class CPatternSupportResistance
             ' No prior results are passed, so this is always a full scan of every record.
             RunPatterns(0, oDP.NumRec - 1, oDP, oIndicatorLib, Nothing, Nothing, slPatternData, slForming1)
 
-            atPDS = GetData(slPatternData)
-            Return atPDS
+            Return GetData(slPatternData)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDebugInfo)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDebugInfo, False)
         End Try
