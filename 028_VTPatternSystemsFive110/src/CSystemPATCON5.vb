@@ -40,9 +40,9 @@ Public Class CSystemPATCON5
     ' **************************************************************************
     Overrides ReadOnly Property AdvisorText() As String
         Get
-            ' ERROR_LABEL is handed to the exception filter, and its content is appended to the
+            ' sNativeInfo is handed to the exception filter, and its content is appended to the
             ' logged stack trace.
-            Dim ERROR_LABEL As String = ""
+            Dim sNativeInfo As String = ""
 
             ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers() can
             ' still read the native exception there. If the filter declines, the exception
@@ -52,8 +52,8 @@ Public Class CSystemPATCON5
                 '** Return a constant...
                 AdvisorText = "a Consolidation Pattern"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -77,15 +77,15 @@ Public Class CSystemPATCON5
     ' *
     ' **************************************************************************
     Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             ' Zero means no records are skipped before the system tracks its own position. A
             ' caught exception also leaves the result at 0.
             WarmupPeriod = 0
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -96,14 +96,14 @@ Public Class CSystemPATCON5
     ' *
     ' **************************************************************************
     Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             ' No parameter is checked, so any combination is reported valid.
             ValidParameters = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -132,7 +132,7 @@ Public Class CSystemPATCON5
                                     ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase)
 
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim nRec As Integer
         Dim nMaxVectorsToTry As Integer
@@ -178,8 +178,8 @@ Public Class CSystemPATCON5
                                     oDP, oSignals, oIndicators, Nothing, False, moPattern, ePatternPower, _
                                     nRec, nMaxVectorsToTry, sPatternCode, nWhichTerms)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -194,7 +194,7 @@ Public Class CSystemPATCON5
                                 ByVal oSignals As CSignalsBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
                                 ByVal oPlot As CSystemPlotBase)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim pat As CPatternBase.TypePatternResult()
         Dim nRec As Integer
@@ -246,8 +246,8 @@ Public Class CSystemPATCON5
             ' Draws the results returned above on oPlot.
             PlotSignals(pat, oDP, oSignals, oIndicators, oPlot, True, moPattern)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -277,12 +277,12 @@ Public Class CSystemPATCON5
                                             ByVal oIndicators As CIndicatorLibBase, _
                                             ByVal nIndex As Integer, _
                                             ByRef afMeasurement() As Single)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 End Class

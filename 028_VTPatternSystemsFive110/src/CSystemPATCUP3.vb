@@ -30,7 +30,7 @@ Public Class CSystemPATCUP3
                                 ByVal oSignals As CSignalsBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
                                 ByVal oPlot As CSystemPlotBase)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim pat As CPatternBase.TypePatternResult()
 
@@ -69,8 +69,8 @@ Public Class CSystemPATCUP3
                                     0, 1000)
             PlotSignals(pat, oDP, oSignals, oIndicators, oPlot, True, moPattern)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -78,7 +78,7 @@ Public Class CSystemPATCUP3
                                     ByVal oDP As CNSDPBase, _
                                     ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim nParam As Integer
         Dim lParamIndex As Integer
@@ -103,21 +103,21 @@ Public Class CSystemPATCUP3
                                     moPattern, MyBase.ParameterValue(MyBase.NumParameters - 1), _
                                     0, 1000)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
 
     Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             ' Warmup is the largest value of system parameter 1, rounded: 20.4 gives 20 records.
             WarmupPeriod = CInt(afMaxParam(1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 End Class

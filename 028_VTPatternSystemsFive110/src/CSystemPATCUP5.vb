@@ -35,7 +35,7 @@ Public Class CSystemPATCUP5
     ' **************************************************************************
     Overrides ReadOnly Property AdvisorText() As String
         Get
-            Dim ERROR_LABEL As String = ""
+            Dim sNativeInfo As String = ""
 
             ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers()
             ' still sees the native exception. Exceptions the filter declines propagate. After a
@@ -44,8 +44,8 @@ Public Class CSystemPATCUP5
                 '** Return a constant...
                 AdvisorText = "a Cup and Handle Pattern"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -69,15 +69,15 @@ Public Class CSystemPATCUP5
     ' *
     ' **************************************************************************
     Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             ' Zero means no records are skipped, unlike CSystemPATCUP3, which takes its warmup
             ' from a parameter maximum. A caught exception also leaves the result at 0.
             WarmupPeriod = 0
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -88,14 +88,14 @@ Public Class CSystemPATCUP5
     ' *
     ' **************************************************************************
     Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             ' No parameter is checked, so any value is reported valid.
             ValidParameters = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -124,7 +124,7 @@ Public Class CSystemPATCUP5
                                     ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase)
 
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim nRec As Integer
         Dim nMaxVectorsToTry As Integer
@@ -151,8 +151,8 @@ Public Class CSystemPATCUP5
                                     oDP, oSignals, oIndicators, Nothing, False, moPattern, ePatternPower, _
                                     nRec, nMaxVectorsToTry, sPatternCode, CPatternPlotManager.enuPatternTerm.enuPatternTermSML)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -167,7 +167,7 @@ Public Class CSystemPATCUP5
                                 ByVal oSignals As CSignalsBase, _
                                 ByVal oIndicators As CIndicatorLibBase, _
                                 ByVal oPlot As CSystemPlotBase)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim pat As CPatternBase.TypePatternResult()
         Dim nRec As Integer
@@ -201,8 +201,8 @@ Public Class CSystemPATCUP5
             ' Draws the results returned above on oPlot.
             PlotSignals(pat, oDP, oSignals, oIndicators, oPlot, True, moPattern)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -232,12 +232,12 @@ Public Class CSystemPATCUP5
                                         ByVal oIndicators As CIndicatorLibBase, _
                                         ByVal nIndex As Integer, _
                                         ByRef afMeasurement() As Single)
-        Dim ERROR_LABEL As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), ERROR_LABEL)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & ERROR_LABEL, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 End Class

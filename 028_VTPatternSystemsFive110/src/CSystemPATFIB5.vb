@@ -37,16 +37,16 @@ Public Class CSystemPATFIB5
     '
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 AdvisorText = "a Fibonacci Retracement Pattern"
                 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers
                 ' still sees the faulting context there. If the filter returns False, the
                 ' exception goes to the caller unlogged. After a logged exception the property
                 ' returns Nothing.
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
 
@@ -60,14 +60,14 @@ Public Class CSystemPATFIB5
     '
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Returns 0 whatever afMaxParm holds, so no leading records are held back for warm-up.
             WarmupPeriod = 0
                 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -80,15 +80,15 @@ Public Class CSystemPATFIB5
     '
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Always accepts the parameters and leaves sErrorDescription as it came in. Range
             ' problems show up later, such as a too large code selector.
             ValidParameters = True
                     
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -103,7 +103,7 @@ Public Class CSystemPATFIB5
                                        ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                                        ByVal oIndicators As CIndicatorLibBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nState As Integer
         Dim nMaxSwingCount As Integer
@@ -144,8 +144,8 @@ Public Class CSystemPATFIB5
             RunSignals(lStartRec, lEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, nPower, _
                        nState, nMaxSwingCount, sCode, nTerm)
                       
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -159,7 +159,7 @@ Public Class CSystemPATFIB5
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim aPatternResults() As CPatternBase.TypePatternResult
 
@@ -211,8 +211,8 @@ Public Class CSystemPATFIB5
             ' the results.
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)
                         
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -231,12 +231,12 @@ Public Class CSystemPATFIB5
                                                      ByVal nIndex As Integer, _
                                                      ByRef afMeasurement() As Single)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub

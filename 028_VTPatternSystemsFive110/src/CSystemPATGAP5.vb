@@ -35,16 +35,16 @@ Public Class CSystemPATGAP5
     '
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 AdvisorText = "a Gap Pattern"
                 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 ' The When filter runs before unwinding, which is why Marshal.GetExceptionPointers
                 ' is read there. If the filter returns False the exception reaches the caller
                 ' unlogged, and after a logged one the property returns Nothing.
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
 
@@ -58,14 +58,14 @@ Public Class CSystemPATGAP5
     '
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Returns 0 for any afMaxParm, so signals may start at the first record.
             WarmupPeriod = 0
                                 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -78,15 +78,15 @@ Public Class CSystemPATGAP5
     '
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
                         
         Try
             ' Always True and sErrorDescription is left untouched, so a code selector beyond the
             ' list is not caught here.
             ValidParameters = True
                     
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -99,7 +99,7 @@ Public Class CSystemPATGAP5
     '
     Public Overrides Sub CreateSignals(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nState As Integer
         Dim nMaxSwingCount As Integer
@@ -131,8 +131,8 @@ Public Class CSystemPATGAP5
                        nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
                        CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
             
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
         
     End Sub
@@ -147,7 +147,7 @@ Public Class CSystemPATGAP5
                                     ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase, _
                                     ByVal oPlot As CSystemPlotBase)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim aPatternResults() As CPatternBase.TypePatternResult
 
@@ -192,8 +192,8 @@ Public Class CSystemPATGAP5
             'Plot the system results
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)
                         
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -211,12 +211,12 @@ Public Class CSystemPATGAP5
                                                      ByVal nIndex As Integer, _
                                                      ByRef afMeasurement() As Single)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub

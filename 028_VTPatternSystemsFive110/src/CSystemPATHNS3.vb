@@ -34,7 +34,7 @@ Public Class CSystemPATHNS3
                                     ByVal oIndicators As CIndicatorLibBase, _
                                     ByVal oPlot As CSystemPlotBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim aPatternResults() As CPatternBase.TypePatternResult
         
@@ -73,8 +73,8 @@ Public Class CSystemPATHNS3
             'Plot the system results
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
     
@@ -90,7 +90,7 @@ Public Class CSystemPATHNS3
                                        ByVal oSignals As CSignalsBase, _
                                        ByVal oIndicators As CIndicatorLibBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nParam As Integer
         Dim nSystemParams As Integer
@@ -115,8 +115,8 @@ Public Class CSystemPATHNS3
             RunSignals(nStartRec, nEndRec, oDP, oSignals, oIndicators, Nothing, False, moPattern, _
                        MyBase.ParameterValue(MyBase.NumParameters - 1), 0, 1000)
             
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -127,14 +127,14 @@ Public Class CSystemPATHNS3
     '---------------------------------------------------------------------------------------
     '
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             'Pattern period
             WarmupPeriod = CInt(afMaxParam(5))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 

@@ -29,15 +29,15 @@ Public Class CSystemPATHNS5
     '
     Public Overrides ReadOnly Property AdvisorText() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 AdvisorText = "a Head and Shoulders Pattern"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 ' Logged only when the When filter accepts the exception; otherwise it propagates.
                 ' After logging, the property returns Nothing.
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
 
@@ -50,14 +50,14 @@ Public Class CSystemPATHNS5
     '---------------------------------------------------------------------------------------
     '
     Public Overrides Function WarmupPeriod(ByRef afMaxParm() As Single) As Integer
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Returns 0 regardless of afMaxParm, so no warm-up records are skipped.
             WarmupPeriod = 0
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -69,15 +69,15 @@ Public Class CSystemPATHNS5
     '
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' Always True and sErrorDescription is left unchanged; parameter 0 goes to RunSignals
             ' as the power without a range check.
             ValidParameters = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -91,7 +91,7 @@ Public Class CSystemPATHNS5
                                        ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                                        ByVal oIndicators As CIndicatorLibBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim nState As Integer
         Dim nMaxSwingCount As Integer
@@ -118,8 +118,8 @@ Public Class CSystemPATHNS5
                        nState, nMaxSwingCount, sCode, CPatternPlotManager.enuPatternTerm.enuPatternTermShort Or _
                        CPatternPlotManager.enuPatternTerm.enuPatternTermMedium Or CPatternPlotManager.enuPatternTerm.enuPatternTermLong)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -132,7 +132,7 @@ Public Class CSystemPATHNS5
     Public Overrides Sub CreatePlot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, _
                                     ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim aPatternResults() As CPatternBase.TypePatternResult
 
@@ -173,8 +173,8 @@ Public Class CSystemPATHNS5
             'Plot the system results
             PlotSignals(aPatternResults, oDP, oSignals, oIndicators, oPlot, True, moPattern)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -192,12 +192,12 @@ Public Class CSystemPATHNS5
                                                      ByVal nIndex As Integer, _
                                                      ByRef afMeasurement() As Single)
 
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
