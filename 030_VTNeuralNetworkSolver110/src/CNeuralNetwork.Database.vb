@@ -228,14 +228,14 @@ Partial Public Class CNeuralNetwork
     ''' FilterNativeException accepts them; any others propagate to the caller.
     ''' </summary>
     Public Shared Sub DeleteResults(ByVal sPath As String, ByVal sUniqueID As String, ByVal bResume As Boolean)
-        Dim sThisProc As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             DeleteNetwork(sPath, sUniqueID, True, bResume)
             DeleteNetwork(sPath, sUniqueID, False, bResume)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
-                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
     
@@ -244,7 +244,7 @@ Partial Public Class CNeuralNetwork
     ''' when it exists, so calling this again does no harm.
     ''' </summary>
     Public Shared Sub DeleteNetwork(ByVal sPath As String, ByVal sUniqueID As String, ByVal bLong As Boolean, ByVal bResume As Boolean)
-        Dim sThisProc As String = ""
+        Dim sNativeInfo As String = ""
         Dim oConn As CADOConnection = Nothing
         
         Try
@@ -285,9 +285,9 @@ Partial Public Class CNeuralNetwork
             oConn.Close()
             oConn.Dispose()
             oConn = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
-                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         Finally
             If oConn IsNot Nothing Then oConn.Dispose()
         End Try
@@ -297,7 +297,7 @@ Partial Public Class CNeuralNetwork
                                      ByRef bLongNet As Boolean, ByRef bShortNet As Boolean, _
                                      ByRef bLongStat As Boolean, ByRef bShortStat As Boolean, _
                                      ByRef bLongData As Boolean, ByRef bShortData As Boolean)
-        Dim sThisProc As String = ""
+        Dim sNativeInfo As String = ""
         
         Try
             ' A network counts as present when its info table exists. Stats count as present when
@@ -308,16 +308,16 @@ Partial Public Class CNeuralNetwork
             bShortStat = oConn.TableExists(sUniqueID + "_Stats1-S")
             bLongData = oConn.TableExists(sUniqueID + LONG_DATA_TABLE)
             bShortData = oConn.TableExists(sUniqueID + SHORT_DATA_TABLE)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
-                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
 
     Public Sub GetNetworkInfo(ByVal sPath As String, ByVal sUniqueID As String, ByVal sSymbol As String, ByVal dDate As Date, ByVal nIndividual As Integer, _
                               ByRef bLong As Boolean, ByRef bShort As Boolean, ByRef sResultLong As String, ByRef sResultShort As String, _
                               ByVal oLongNN As CNeuralNetwork, ByVal oShortNN As CNeuralNetwork)
-        Dim sThisProc As String = ""
+        Dim sNativeInfo As String = ""
         Dim oIni As CIni = Nothing
         Dim oADOXDB As dao.Database = Nothing
         Try
@@ -499,9 +499,9 @@ Partial Public Class CNeuralNetwork
             
             oIni.Dispose()
             oIni = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sThisProc)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
-                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sThisProc, False)
+                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         Finally
             If oADOXDB IsNot Nothing Then oADOXDB.Close()
             If oIni IsNot Nothing Then oIni.Dispose()

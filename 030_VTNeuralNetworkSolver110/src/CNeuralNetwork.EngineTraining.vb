@@ -40,7 +40,7 @@ Partial Public Class CNeuralNetwork
     ''' have one entry per row, and afData needs at least mnNumInputs columns.
     ''' </summary>
     Public Sub BatchTrain(ByVal afData(,) As Single, ByVal afTarget() As Single, ByVal abOutlier() As Boolean)
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             Dim adWhoAvgGrad1() As Double
@@ -258,8 +258,8 @@ Partial Public Class CNeuralNetwork
                 Next
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -270,7 +270,7 @@ Partial Public Class CNeuralNetwork
     ''' activations are kept in mafNet and mafNet2 for BatchTrain.
     ''' </summary>
     Public Function RunNetwork(ByVal afInputs() As Single) As Double
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
 
         Dim nInp As Integer
         Dim nNeu As Integer
@@ -323,8 +323,8 @@ Partial Public Class CNeuralNetwork
                 Exit Function
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -352,7 +352,7 @@ Partial Public Class CNeuralNetwork
     ''' and returns the value unchanged when mabPerf is False for that input.
     ''' </summary>
     Public Function Rescale(ByVal fValue As Double, ByVal nInp As Integer) As Single
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             If mafGrid Is Nothing Then Exit Function
@@ -386,8 +386,8 @@ Partial Public Class CNeuralNetwork
                 Rescale = fValue
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -396,7 +396,7 @@ Partial Public Class CNeuralNetwork
     ''' pass-through cases.
     ''' </summary>
     Public Function InvRescale(ByVal fValue As Double, ByVal nInp As Integer) As Single
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
 
         Try
             If mafGrid Is Nothing Then Exit Function
@@ -427,8 +427,8 @@ Partial Public Class CNeuralNetwork
                 InvRescale = fValue
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -438,7 +438,7 @@ Partial Public Class CNeuralNetwork
     ''' and True for inputs whose mabPerf flag is False.
     ''' </summary>
     Public Function IsWithinRange(ByVal fValue As Double, ByVal nInp As Integer, ByVal nBound As Integer) As Boolean
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
         Dim dMax As Double
         Dim dMin As Double
 
@@ -456,8 +456,8 @@ Partial Public Class CNeuralNetwork
 
             Return ((fValue >= dMax) And (fValue <= dMin))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -481,7 +481,7 @@ Partial Public Class CNeuralNetwork
                                      ByVal sUniqueID As String, ByVal bLong As Boolean, _
                                      ByVal sSymbol As String, ByVal dStartDate As Date, ByVal dEndDate As Date, _
                                      ByVal nIndividual As Integer) As Integer
-        Dim sLoc As String = ""
+        Dim sNativeInfo As String = ""
         Dim oDst As CADOConnection = Nothing
 
         Try
@@ -641,8 +641,8 @@ Partial Public Class CNeuralNetwork
                 Throw New CException(Err.Number, Err.Description, ex)
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
             If oDst IsNot Nothing Then oDst.Dispose()
         End Try

@@ -91,7 +91,7 @@ Partial Public Class CNeuralNetwork
     ' Determines whether the network is trained
     Public Function IsTrainedSymbol(ByVal oConn As VelnoMex.CADOConnection, ByVal sUniqueID As String, _
                               ByVal sSymbol As String) As Boolean
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             Dim asTrainedSymbols As String()
@@ -106,8 +106,8 @@ Partial Public Class CNeuralNetwork
                 Next
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function
@@ -143,7 +143,7 @@ Partial Public Class CNeuralNetwork
         Dim bInLong As Boolean
         Dim bInShort As Boolean
 
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' Only asSymbols is cleared here; adDates and anIndividuals keep what the caller
@@ -247,8 +247,8 @@ Partial Public Class CNeuralNetwork
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function
@@ -382,7 +382,7 @@ Partial Public Class CNeuralNetwork
         'it must get certainty information for both
         'Next it calculates all of the certainties for a global symbol
 
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
 
             ' This connection stays open while GetNoOfIterations and GetInfo open their own on the
@@ -428,8 +428,8 @@ Partial Public Class CNeuralNetwork
 
             oConn.Close()
             oConn.Dispose()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -457,7 +457,7 @@ Partial Public Class CNeuralNetwork
 
 
         '//////////////////////////////////////////////////////////////////////////
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             'Connect to the Access database
             oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
@@ -502,8 +502,8 @@ Partial Public Class CNeuralNetwork
             oConn.Dispose()
 
             Return nAns
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -522,7 +522,7 @@ Partial Public Class CNeuralNetwork
         Dim sTableName As String    'Table being opened
         Dim n As Integer            'the index variable
 
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Connect to the Access database
             oConn = New VelnoMex.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath)
@@ -568,15 +568,15 @@ Partial Public Class CNeuralNetwork
             oDS = Nothing
             oConn.Close()
             oConn.Dispose()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
 
     ' Set up manBins from anTypes array given and the values in the settings
     Public Sub SetBinArray(ByVal anInputTypes() As Integer)
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim nInput As Integer
 
@@ -607,14 +607,14 @@ Partial Public Class CNeuralNetwork
 
             Next nInput
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
     'Initializes data and array values
     Public Sub InitializeSettings()
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             'Defaults
             mbAutomatic = True
@@ -631,8 +631,8 @@ Partial Public Class CNeuralNetwork
 
             ' Must run after mnNumInputs is set, since the automatic settings are derived from it.
             SetAutomaticSettings()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
@@ -644,7 +644,7 @@ Partial Public Class CNeuralNetwork
     ''' samples; 4 inputs give 6 hidden and 150, raised to 500.
     ''' </summary>
     Public Sub SetAutomaticSettings()
-        Dim sReference As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Set Optimum Settings
             mnNumHiddenNeurons = CShort(1.5 * mnNumInputs)
@@ -658,8 +658,8 @@ Partial Public Class CNeuralNetwork
             mfMomentum = 0.75
             mfMaxError = 5
             mfOutlierStDev = 5
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sReference)
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sReference, False)
+        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Sub
