@@ -29,7 +29,7 @@ Public Class CFixConnection
    Private ReadOnly SENDERCOMPANYID As String
    Private ReadOnly SENDERSUBID As String
    Private ReadOnly ONBEHALFOFCOMPID As String
-   Private ReadOnly CANADACLIENTID As String 'INT-1984
+   Private ReadOnly CANADACLIENTID As String
    Private ReadOnly msConfigName As String
    Private ReadOnly mnDoType As CFixServer.enuDoType
    Private ReadOnly mbPolicySilverlight As Boolean
@@ -44,7 +44,7 @@ Public Class CFixConnection
    Private moOATSLog As CFixServer
    Private mbSkipSendingMessage As Boolean
 
-   Private mbGXisIB As Boolean 'INT-2222
+   Private mbGXisIB As Boolean
 
    '------------------------------------------------------------------------------------------
    'THREAD SAFE
@@ -62,7 +62,7 @@ Public Class CFixConnection
    Private moSocket As CFixSocket
    Private moSocketStreamLock As New ReaderWriterLockSlim
    Private msRemoteIPAddress As String
-   Private msRemoteIPAddressPure As String 'QA-3107
+   Private msRemoteIPAddressPure As String
 
    '------------------------------------------------------------------------------------------
    'THREAD SAFE and need to be synched to UI thread
@@ -151,7 +151,7 @@ Public Class CFixConnection
       SENDERCOMPANYID = sSENDERCOMPANYID
       SENDERSUBID = sSENDERSUBID
       ONBEHALFOFCOMPID = sONBEHALFOFCOMPID
-      CANADACLIENTID = sCANADACLIENTID 'INT-1984
+      CANADACLIENTID = sCANADACLIENTID
 
       msRootPath = sROOTPATH
       msConnectionID = sConnectionID
@@ -166,7 +166,7 @@ Public Class CFixConnection
       moLog = oLog
       moOATSLog = oOATSLog
 
-      mbGXisIB = bGXisIB 'INT-2222
+      mbGXisIB = bGXisIB
 
       moSendQueue = New Queue(Of CMessage)(INITIALQUEUECAPACITY)
       moHistoricalMessages = New List(Of CMessage)(1000)
@@ -244,7 +244,7 @@ Public Class CFixConnection
       Dim abMsg() As Byte
       Dim nNumBytes As Integer
       Dim nChecksum As Integer
-      Dim bCanadaMsg As Boolean 'INT-1984
+      Dim bCanadaMsg As Boolean
       Dim sBodyBeforeChecksum As String
       Dim sType As String
       Dim sMessage As String
@@ -259,15 +259,13 @@ Public Class CFixConnection
          sCustomFIX &= "9751=" & CInt(oMsg.SendToType) & Chr(1) & "9752=" & oMsg.SendTo & Chr(1)
       End If
 
-      'INT-1984 START
       If IsNexaConnection() AndAlso CANADACLIENTID.Length > 0 Then
          If TypeOf oMsg Is CMessageD_OrderSingle OrElse TypeOf oMsg Is CMessageF_OrderCancel OrElse TypeOf oMsg Is CMessageG_OrderCancelReplace Then
             sCustomFIX &= "109=" & CANADACLIENTID & Chr(1)
          End If
       End If
-      'INT-1984 END
 
-      'QA-3483 - Nexa fix session rules ban Custom FIX tags like 9753= and 9757=
+      'Nexa fix session rules ban Custom FIX tags like 9753= and 9757=
       Dim sAdditionalAttributes As String
       If IsNexaConnection() Then
          sAdditionalAttributes = RemoveAllCustomTags(oMsg.MessageCustom)
@@ -287,9 +285,9 @@ Public Class CFixConnection
             nNumBytes = StringToBytes(sMessage, abMsg, 0)
             sBodyBeforeChecksum = ""
          Else
-            bCanadaMsg = Not sAdditionalAttributes.Contains(Chr(1) & "167=FUT" & Chr(1)) 'QA-2232 INT-2222
+            bCanadaMsg = Not sAdditionalAttributes.Contains(Chr(1) & "167=FUT" & Chr(1))
 
-            'INT-2222 START - GX gets multi leg messages differently and we need to pass the right information to the client so that it can know
+            'GX gets multi leg messages differently and we need to pass the right information to the client so that it can know
             sType = oMsg.MsgType
             If bGXisIB AndAlso IsNexaConnection() Then
                Select Case sType
@@ -308,7 +306,6 @@ Public Class CFixConnection
 
                End Select
             End If
-            'INT-2222 END
 
             sMessage = "35=" & sType & Chr(1) _
                      & "34=" & oMsg.SendSeqNumber & Chr(1) _
@@ -404,7 +401,7 @@ Public Class CFixConnection
             Dim nStart As Integer = InStr(sMessage, Chr(1) & sTag & "=")
             If nStart > 0 Then
                Dim nFinish As Integer = InStr(nStart + 1, sMessage, Chr(1))
-               sMessage = sMessage.Substring(0, nStart) & If(nFinish > 0, sMessage.Substring(nFinish), "")  'QA-3483
+               sMessage = sMessage.Substring(0, nStart) & If(nFinish > 0, sMessage.Substring(nFinish), "")
             End If
             If nStart <= 0 Then Exit Do
          Loop
@@ -416,7 +413,7 @@ Public Class CFixConnection
    Private Function RemoveAllCustomTags(ByVal sMessage As String) As String
       Dim bMLEG As Boolean
 
-      '3rd parties will add other tags after the user ID and so we cannot remove all tags after the first custom FIX tag (QA-3483)
+      '3rd parties will add other tags after the user ID and so we cannot remove all tags after the first custom FIX tag
       Dim sList As String() = {"9751", "9752", "9753", "9754", "9755", "9756", "9757"}
 
       Dim nOldStart As Integer = 1
@@ -440,7 +437,7 @@ Public Class CFixConnection
    End Function
 
    Private Function IsNexaConnection() As Boolean
-      If msConfigName = "NEXACONNECT" OrElse msConfigName = "IBCONNECT" Then Return True 'Second config is InteractiveBrokers 'INT-2222
+      If msConfigName = "NEXACONNECT" OrElse msConfigName = "IBCONNECT" Then Return True 'Second config is InteractiveBrokers
 
       Return False
    End Function
@@ -448,7 +445,6 @@ Public Class CFixConnection
    Friend Sub ClearHistoricalMessages()
       moHistoricalMessages.Clear()
 
-      'INT-4133
       If moLog IsNot Nothing Then moLog.AddMsgToLog("", CMessage.FormatMessage(CMessage.enuTCPDirection.enuNotSet, Now, "", "", RemoteIPAddress, "Clearing history queue."), False)
    End Sub
 
@@ -472,7 +468,6 @@ Public Class CFixConnection
    End Function
 
    Friend Sub Connect(ByVal sIPAddress As String, ByVal nPort As Integer)
-      'QA-1634
       ResetSSL()
       InitializeSSL()
       mdLastMsgReceived = Now
@@ -485,7 +480,6 @@ Public Class CFixConnection
 
    Private Sub InternalDisconnect()
       'Internal helper functions for Connect / Disconnect... they actually do work now
-      '   QA-976
       If moLog IsNot Nothing Then moLog.AddMsgToLog("", CMessage.FormatMessage(CMessage.enuTCPDirection.enuNotSet, Now, "", "", msRemoteIPAddress, "DISCONNECT"), False)
 
       moSocketStreamLock.EnterWriteLock()
@@ -495,7 +489,6 @@ Public Class CFixConnection
             moSocket = Nothing
          End If
 
-         'QA-1701
          mbSecureSSL = False
          mabPublicKey = Nothing
 
@@ -577,7 +570,7 @@ Public Class CFixConnection
 
          ReadFromSocket()
 
-         'QA-976... only after we have attempted to read one more time is it acceptable to disconnect from the socket
+         'Only after we have attempted to read one more time is it acceptable to disconnect from the socket
          If mbDoDisconnect Then
             mbDoDisconnect = False
             WriteToSocket() 'attempt to socket out any messages that are currently in the send queue
@@ -740,7 +733,7 @@ Public Class CFixConnection
                   If nAckCount = 0 AndAlso nOffsetInMessage < nNumBytesToRead AndAlso Not moSocket.DataAvailable Then Thread.Sleep(50)
 
                   If nAckCount > 0 Then dNow = Now
-               Loop While nOffsetInMessage < nNumBytesToRead AndAlso dNow.AddSeconds(60) > Now 'QA-5407
+               Loop While nOffsetInMessage < nNumBytesToRead AndAlso dNow.AddSeconds(60) > Now
 
                nNumberRead = nOffsetInMessage
 
@@ -808,7 +801,6 @@ Public Class CFixConnection
                   If mnTraceLevel = 4 AndAlso sMessageFIXString.Length >= 2500 Then
                   End If
 
-                  'QA-2351
                   sHeaderFIXString = "8=FIX." & FIXVERSION & Chr(1) & "9="
 
                   If StrComp(sMessageFIXString.Substring(0, sHeaderFIXString.Length), sHeaderFIXString, CompareMethod.Binary) <> 0 Then
@@ -829,7 +821,7 @@ Public Class CFixConnection
                   End Try
 
                   If oMsg IsNot Nothing Then
-                     oMsg.TCPTime = dTCPTime 'this is the message TCPTime when the message actually gets out of the queue and logged with this timestamp... INT-1006
+                     oMsg.TCPTime = dTCPTime 'this is the message TCPTime when the message actually gets out of the queue and logged with this timestamp...
                      If mnDoType = CFixServer.enuDoType.enuTCPListenMulti Then
                         oMsg.UserID = msGXTraderUserID
                         oMsg.SetSendTo(enuSendTo.enuConnection, msConnectionID)
@@ -1066,7 +1058,7 @@ Public Class CFixConnection
       Set(ByVal value As CFixSocket)
          moSocket = value
          msRemoteIPAddress = GetRemoteIPAddress()
-         msRemoteIPAddressPure = GetRemoteIPAddressPure() 'QA-3107
+         msRemoteIPAddressPure = GetRemoteIPAddressPure()
       End Set
    End Property
    Public ReadOnly Property DataAvailable() As Boolean
@@ -1100,7 +1092,6 @@ Public Class CFixConnection
       End Get
    End Property
 
-   'QA-3107
    Public ReadOnly Property RemoteIPAddressPure() As String
       Get
          Dim sError As String = ""
@@ -1119,7 +1110,6 @@ Public Class CFixConnection
       Return ""
    End Function
 
-   'QA-3107
    Private Function GetRemoteIPAddressPure() As String
       If moSocket IsNot Nothing Then Return moSocket.RemoteIPAddressPure
       Return ""

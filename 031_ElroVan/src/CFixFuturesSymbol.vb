@@ -19,7 +19,7 @@ Public Class CFixFuturesSymbol
     Friend ReadOnly Multiplier As Single
     Public Shared Function IsFutureSymbol(ByVal sSymbol As String) As Boolean
         Const PROCNAME As String = "IsFutureSymbol"
-        Dim sState As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' At least three characters are needed: one or more for the root, then month and year.
             If sSymbol.Length < 3 Then Return False
@@ -36,15 +36,15 @@ Public Class CFixFuturesSymbol
                 Return False
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sState)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                                                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sState, False)
+                                                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Shared Function FutureRootSymbol(ByVal sSymbol As String) As String
         Const PROCNAME As String = "FutureRootSymbol"
-        Dim sState As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             If Not CFixFuturesSymbol.IsFutureSymbol(sSymbol) Then Return ""
             If sSymbol.Length <= 2 Then
@@ -52,9 +52,9 @@ Public Class CFixFuturesSymbol
             End If
             ' Drops the month and year and upper-cases the root: "esz4" gives "ES".
             Return sSymbol.Substring(0, sSymbol.Length - 2).ToUpper
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sState)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
-                                                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sState, False)
+                                                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 

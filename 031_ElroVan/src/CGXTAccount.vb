@@ -19,7 +19,7 @@ Public Class CGXTAccount
     ''' default value, False.
     ''' </summary>
     Public Shared Function ValidAccountData(ByVal sAccountData As String, ByVal nDataSource As CFixServer.enuCreationSource, ByRef sErrorMsg As String) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim sDelim() As String
             Dim sFields() As String
@@ -148,9 +148,9 @@ Public Class CGXTAccount
 
             'If we make it here, everything checks out!
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     'THREADING: DOESN'T MUST BE DONE IN LOCK BLOCK
@@ -160,9 +160,8 @@ Public Class CGXTAccount
         ' message, with ChrW(3) between positions. Positions are copied under the read lock and
         ' formatted after the lock is released, so a position added or removed during formatting
         ' does not change this message.
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
-            Dim sRet As String
             'Use the dictionary (to maintain performance while minimizing lock time)
             'Enclosed portion must be minimized for performance!
             Dim colPositions As Dictionary(Of String, CGXTPosition)
@@ -208,7 +207,7 @@ Public Class CGXTAccount
             ' masFields 10 to 14 and 17 to 20 are echoed at the same indexes. The trailing ';'
             ' before ChrW(2) makes the header split into 31 fields, which meets the at-least-23
             ' rule for Fix records.
-            sRet = "ACCOUNT;" & Me.msOfficeCode & ";" & Me.msRepCode & ";" & Me.msCorrespondentCode & ";" & Me.msAccountNumber & ";;;" & Me.msCurrencyCode & ";" & _
+            Return "ACCOUNT;" & Me.msOfficeCode & ";" & Me.msRepCode & ";" & Me.msCorrespondentCode & ";" & Me.msAccountNumber & ";;;" & Me.msCurrencyCode & ";" & _
                 dTotalLongPositionValue.ToString(goUSCulture) & ";" & Me.mdCurrentCash.ToString(goUSCulture) & ";" & _
                 Me.masFields(10) & ";" & Me.masFields(11) & ";" & Me.masFields(12) & ";" & Me.masFields(13) & ";" & Me.masFields(14) & ";" & _
                 Me.mdBuyingPowerOvernightBeginning.ToString(goUSCulture) & ";" & Me.mdTotalEquity.ToString(goUSCulture) & ";" & _
@@ -217,11 +216,9 @@ Public Class CGXTAccount
                 Me.mnDayTradeMultiplier & ";" & Me.mnOvernightMultiplier & ";" & _
                 Me.mdRealizedProfitLoss.ToString(goUSCulture) & ";" & Me.mdRealizedDeltaEquity.ToString(goUSCulture) & ";" & Me.msCostBasis & ";" & _
                 dTotalShortPositionValue.ToString(goUSCulture) & ";" & ChrW(2) & sbMsg.ToString
-
-            Return sRet
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     ''' <summary>
@@ -229,7 +226,7 @@ Public Class CGXTAccount
     ''' The lock is released in Finally before the outer filter sees the exception.
     ''' </summary>
     Public Sub AddPosition(ByVal oPosition As CGXTPosition)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moLockPositions.EnterWriteLock()
             Try
@@ -238,9 +235,9 @@ Public Class CGXTAccount
                 moLockPositions.ExitWriteLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
     ''' <summary>
@@ -248,7 +245,7 @@ Public Class CGXTAccount
     ''' leaves the list unchanged.
     ''' </summary>
     Public Sub RemovePosition(ByVal oPosition As CGXTPosition)
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moLockPositions.EnterWriteLock()
             Try
@@ -256,9 +253,9 @@ Public Class CGXTAccount
             Finally
                 moLockPositions.ExitWriteLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -267,7 +264,7 @@ Public Class CGXTAccount
     ''' on a duplicate.
     ''' </summary>
     Public Function PositionExists(ByVal sSymbol As String) As Boolean
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moLockPositions.EnterReadLock()
             Try
@@ -275,9 +272,9 @@ Public Class CGXTAccount
             Finally
                 moLockPositions.ExitReadLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     ''' <summary>
@@ -285,7 +282,7 @@ Public Class CGXTAccount
     ''' lock, so the entry cannot disappear between them.
     ''' </summary>
     Public Function Position(ByVal sSymbol As String) As CGXTPosition
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moLockPositions.EnterReadLock()
             Try
@@ -297,13 +294,13 @@ Public Class CGXTAccount
             Finally
                 moLockPositions.ExitReadLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     Public Function PositionsCount() As Integer
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             moLockPositions.EnterReadLock()
             Try
@@ -311,9 +308,9 @@ Public Class CGXTAccount
             Finally
                 moLockPositions.ExitReadLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
@@ -323,7 +320,7 @@ Public Class CGXTAccount
     ''' </summary>
     Public ReadOnly Property Positions() As SortedList(Of String, CGXTPosition)
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 'Always returns a sorted list. Can be used for binding.
                 moLockPositions.EnterReadLock()
@@ -332,9 +329,9 @@ Public Class CGXTAccount
                 Finally
                     moLockPositions.ExitReadLock()
                 End Try
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -345,7 +342,7 @@ Public Class CGXTAccount
     ''' logged failure the caller gets partial results rather than Nothing.
     ''' </summary>
     Public Sub GetOpenClosedPositions(ByRef colClosed As Dictionary(Of String, CGXTPosition), ByRef colOpen As Dictionary(Of String, CGXTPosition))
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim colExecReports As SortedList(Of String, CGXTOrder)
             Dim oExecReport As CGXTOrder
@@ -421,9 +418,9 @@ Public Class CGXTAccount
                     colOpen.Add(oClosedPosition.Symbol, oClosedPosition)
                 End If
             Next
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
     'THREADING: DOESN'T MUST BE DONE IN LOCK BLOCK
@@ -431,7 +428,7 @@ Public Class CGXTAccount
     Public Function TotalPositionValue(ByVal bRT As Boolean) As Double
         ' Sums TotalValue over every position, including those with quantity 0. With no positions
         ' the result is 0.
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim dTotal As Double
             Dim oPosition As CGXTPosition
@@ -449,9 +446,9 @@ Public Class CGXTAccount
                 dTotal += oPosition.TotalValue(bRT)
             Next
             Return dTotal
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     'THREADING: DOESN'T MUST BE DONE IN LOCK BLOCK
@@ -459,7 +456,7 @@ Public Class CGXTAccount
     Public Function TotalLongPositionValue(ByVal bRT As Boolean) As Double
         ' Only positions with quantity above 0 count, so flat positions are left out of both the
         ' long and the short totals.
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim dTotal As Double
             Dim oPosition As CGXTPosition
@@ -480,16 +477,16 @@ Public Class CGXTAccount
                 End If
             Next
             Return dTotal
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
     'THREADING: DOESN'T MUST BE DONE IN LOCK BLOCK
 
     Public Function TotalShortPositionValue(ByVal bRT As Boolean) As Double
         ' Only positions with quantity below 0 count.
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim dTotal As Double
             Dim oPosition As CGXTPosition
@@ -510,45 +507,45 @@ Public Class CGXTAccount
                 End If
             Next
             Return dTotal
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
 
     Public ReadOnly Property AccountNumber() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return msAccountNumber
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public ReadOnly Property RepCode() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return msRepCode
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Property CorrespondentCode() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return msCorrespondentCode
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal sCorrespondentCode As String)
@@ -558,12 +555,12 @@ Public Class CGXTAccount
 
     Public Property OfficeCode() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return msOfficeCode
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal sOfficeCode As String)
@@ -573,12 +570,12 @@ Public Class CGXTAccount
 
     Public Property CurrencyCode() As String
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return msCurrencyCode
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal sCurrencyCode As String)
@@ -588,12 +585,12 @@ Public Class CGXTAccount
 
     Public Property TotalEquity() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdTotalEquity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dTotalEquity As Double)
@@ -603,12 +600,12 @@ Public Class CGXTAccount
 
     Public Property TotalEquityDelayed() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdTotalEquityDelayed
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dTotalEquity As Double)
@@ -618,12 +615,12 @@ Public Class CGXTAccount
 
     Public Property BuyingPowerDayTradingBeginning() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdBuyingPowerDayTradingBeginning
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -632,12 +629,12 @@ Public Class CGXTAccount
     End Property
     Public Property BuyingPowerDayTradingCurrent() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdBuyingPowerDayTradingCurrent
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -646,12 +643,12 @@ Public Class CGXTAccount
     End Property
     Public Property BuyingPowerOvernightBeginning() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdBuyingPowerOvernightBeginning
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -660,12 +657,12 @@ Public Class CGXTAccount
     End Property
     Public Property BuyingPowerOvernightCurrent() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdBuyingPowerOvernightCurrent
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -675,12 +672,12 @@ Public Class CGXTAccount
 
     Public Property RealizedProfitLoss() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdRealizedProfitLoss
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -692,7 +689,7 @@ Public Class CGXTAccount
     ''' GetOpenClosedPositions. The stored RealizedProfitLoss property is not read here.
     ''' </summary>
     Public Function RealizedProfitLossCalculated() As Double
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim dRetVal As Double
             Dim colOpen As Dictionary(Of String, CGXTPosition)
@@ -708,20 +705,20 @@ Public Class CGXTAccount
                 dRetVal += oPosition.RealizedPL(False)
             Next
             Return dRetVal
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Property RealizedDeltaEquity() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdRealizedDeltaEquity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -733,7 +730,7 @@ Public Class CGXTAccount
     Public Function UnrealizedProfitLossCalculated(ByVal bRT As Boolean) As Double
         ' Sums each position's UnrealizedProfitLoss for the chosen bRT flag. With no positions the
         ' result is 0.
-        Dim sSource As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             Dim dTotal As Double
             Dim oPosition As CGXTPosition
@@ -752,20 +749,20 @@ Public Class CGXTAccount
                 dTotal += oPosition.UnrealizedProfitLoss(bRT)
             Next
             Return dTotal
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             'means we caught CLR exception
-            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Property CurrentCash() As Double
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdCurrentCash
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dAmt As Double)
@@ -775,12 +772,12 @@ Public Class CGXTAccount
 
     Public Property DayTradeMultiplier() As Integer
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mnDayTradeMultiplier
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal nMult As Integer)
@@ -790,12 +787,12 @@ Public Class CGXTAccount
 
     Public Property OvernightMultiplier() As Integer
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mnOvernightMultiplier
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal nMult As Integer)
@@ -805,12 +802,12 @@ Public Class CGXTAccount
 
     Public Property LastRTUpdate() As Date
         Get
-            Dim sSource As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
                 Return mdLastRTUpdate
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 'means we caught CLR exception
-                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
+                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
         Set(ByVal dVal As Date)

@@ -1223,8 +1223,7 @@ Public Class CGXTPosition
                 ' space. "2 XYZ" gives "XYZ"; a part with no space gives 0 and is returned
                 ' whole.
                 Dim nPos As Integer = InStr(sPart, " ")
-                Dim sSymbolPart As String = sPart.Substring(nPos)
-                Return sSymbolPart
+                Return sPart.Substring(nPos)
 
             Else
                 Return Me.msSymbol

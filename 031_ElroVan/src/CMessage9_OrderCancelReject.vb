@@ -12,30 +12,30 @@ Public Class CMessage9_OrderCancelReject
 
     Public Overrides ReadOnly Property MsgType() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 ' "9" is the tag 35 message type for an order cancel reject. It is also the first
                 ' part of UniquePossibleDupeKey.
                 MsgType = "9"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 Name = "9-OrderCancelReject"
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -46,7 +46,7 @@ Public Class CMessage9_OrderCancelReject
     ''' </summary>
     Public Overrides Function Account() As String
 
-        Dim sMethodName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' A tag 1 that is absent or only whitespace falls through to the tag 37 fallback
             ' below.
@@ -67,15 +67,15 @@ Public Class CMessage9_OrderCancelReject
 
             Account = sAcct
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Shared Function CreateMsg(ByVal sAccount As String, ByVal sOrderID As String, ByVal sOrderIDNEXA As String, ByVal sSymbol As String, ByVal sRejectionMsg As String, ByVal nResponseTo As Integer) As String
 
-        Dim sMethodName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' SOH, the field delimiter of the tagged message format.
             Const Mln As String = ChrW(1)
@@ -86,46 +86,46 @@ Public Class CMessage9_OrderCancelReject
             CreateMsg = "1=" & sAccount & Mln & "11=" & sOrderID & Mln & "37=" & sOrderIDNEXA & Mln & "55=" & sSymbol & Mln & "58=" & sRejectionMsg & Mln & _
                                     "102=2" & Mln & "434=" & nResponseTo & Mln
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides ReadOnly Property StoreForResend() As Boolean
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 ' Returning True keeps this message so that it can be sent again.
                 StoreForResend = True
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides ReadOnly Property ReProcessPossibleDupes() As Boolean
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 ' Returning True lets a possible duplicate be processed again, and
                 ' UniquePossibleDupeKey tells the copies apart.
                 ReProcessPossibleDupes = True
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Function UniquePossibleDupeKey() As String
 
-        Dim sMethodName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Every part of this key decides duplicate matching. Adding, removing or reordering a
             ' part makes stored keys stop matching new ones. Account() carries the tag 37
@@ -133,36 +133,36 @@ Public Class CMessage9_OrderCancelReject
             UniquePossibleDupeKey = MsgType & "-" & Account() & "-" & OrderIDClient & "-" & OrderIDNEXA & "-" & _
                 OrderIDToCancel & "-" & CStr(OrderStatus) & "-" & CStr(RejectType)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides ReadOnly Property LogInMainAccountFile() As Boolean
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 LogInMainAccountFile = True
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides ReadOnly Property LogForOATS() As Boolean
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 LogForOATS = True
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -170,59 +170,59 @@ Public Class CMessage9_OrderCancelReject
 
     Public Overrides Function ToString() As String
 
-        Dim sMethodName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' Tag 58 holds the reason text for the refusal.
             ToString = ToStringBase("Details: " & GetField("58"))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Overrides Function ToStringFixViewer(ByVal bVerbose As Boolean) As String
 
-        Dim sMethodName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
         Try
             ' The status code is passed as a one-character string to get its text, and the label
             ' shown is built from OrderIDNEXA, that is tag 37.
             ToStringFixViewer = ToStringBase("MELVOTROOrderIDToCancel: " & OrderIDNEXA & vbCrLf & "OrderStatus: " & _
                 CMessage8_ExecutionReport.OrderStatusFromFieldCode(CStr(OrderStatus)) & "; Details: " & GetField("58"))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                        ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
 
     Public ReadOnly Property OrderStatus() As Char
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 ' CChar keeps only the first character of tag 39. A longer value is cut to one
                 ' character.
                 OrderStatus = CChar(GetField("39"))
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public ReadOnly Property Details() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 Details = GetField("58")
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -231,16 +231,16 @@ Public Class CMessage9_OrderCancelReject
 
     Public ReadOnly Property RejectType() As Integer
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 ' A missing tag 434 reads as 0. Text that is not numeric makes CInt raise an
                 ' exception rather than return 0.
                 RejectType = CInt(GetField("434", "0"))
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -248,14 +248,14 @@ Public Class CMessage9_OrderCancelReject
 
     Public ReadOnly Property OrderIDClient() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 OrderIDClient = GetField("11")
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -263,14 +263,14 @@ Public Class CMessage9_OrderCancelReject
 
     Public ReadOnly Property OrderIDNEXA() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 OrderIDNEXA = GetField("37")
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -278,14 +278,14 @@ Public Class CMessage9_OrderCancelReject
 
     Public ReadOnly Property OrderIDToCancel() As String
         Get
-            Dim sMethodName As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
             Try
 
                 OrderIDToCancel = GetField("41")
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMethodName)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, _
-                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMethodName, False)
+                            ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property

@@ -10,17 +10,17 @@ Public Class CMessageC_EMail
 
     Public Overrides ReadOnly Property MsgType() As String
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 'type=C
                 Return "C"
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -32,7 +32,7 @@ Public Class CMessageC_EMail
     ''' because the function result is never assigned.
     ''' </summary>
     Public Overrides Function Account() As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
@@ -51,10 +51,10 @@ Public Class CMessageC_EMail
 
             Account = sAccount
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -62,16 +62,16 @@ Public Class CMessageC_EMail
 
     Public Overrides ReadOnly Property Name() As String
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Return "C-EMail"
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -84,16 +84,16 @@ Public Class CMessageC_EMail
     ''' </summary>
     Public Overrides ReadOnly Property StoreForResend() As Boolean
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Return False
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -102,16 +102,16 @@ Public Class CMessageC_EMail
 
     Public Overrides ReadOnly Property ReProcessPossibleDupes() As Boolean
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Return False
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -120,16 +120,16 @@ Public Class CMessageC_EMail
 
     Public Overrides ReadOnly Property LogInMainAccountFile() As Boolean
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Return False
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -137,16 +137,16 @@ Public Class CMessageC_EMail
     End Property
     Public Overrides ReadOnly Property LogForOATS() As Boolean
         Get
-            Dim F_s_ERR_SOURCE As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
 
                 Return False
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
                 'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
                 'otherwise let the outer handler or finally block do the standard processing
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
             End Try
 
@@ -158,16 +158,16 @@ Public Class CMessageC_EMail
     ''' result.
     ''' </summary>
     Public Function Subject() As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Return GetField("147")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -177,32 +177,32 @@ Public Class CMessageC_EMail
     ''' Tag 164 doubles as the account for the three update subjects listed in Account().
     ''' </summary>
     Public Function DataID() As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Return GetField("164")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
     End Function
 
     Public Function Data() As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Return GetField("58")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -212,16 +212,16 @@ Public Class CMessageC_EMail
     ''' Summary text for logging. An empty tag shows as an empty value after its label.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
             Return ToStringBase("Subject: " & GetField("147") & ", ID: " & GetField("164") & " Data: " & GetField("58"))
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function
@@ -233,17 +233,17 @@ Public Class CMessageC_EMail
     ''' "ACC7" give "94=0|164=ACC7|147=Position Update|".
     ''' </summary>
     Public Shared Function CreateMsg(ByVal sSubject As String, ByVal sUniqueID As String) As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
 
 
             Return ("94=0" & cFIX_DELIMITER & "164=" & sUniqueID & _
                         cFIX_DELIMITER & "147=" & sSubject & cFIX_DELIMITER)
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
 
@@ -255,29 +255,25 @@ Public Class CMessageC_EMail
     ''' </summary>
     Public Shared Function CreateMsg(ByVal sSubject As String, ByVal sUniqueID As String, ByVal sData As String, _
                                     ByVal nFinalDestinationType As CMessage.enuSendTo, ByVal sFinalDestination As String) As String
-        Dim F_s_ERR_SOURCE As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
-
-            Dim sMsg As String
 
             ' Tag 1 is added only when routing to an account, and it repeats sFinalDestination so
             ' the receiver's Account() reads it directly. For example, with "|" as the delimiter,
             ' n as the numeric value of enuAccount, and destination "ACC1", the result is
             ' "9751=n|9752=ACC1|94=0|164=id|147=subj|58=data|1=ACC1|". Values are inserted
             ' unescaped, so a delimiter inside subject or data splits the field.
-            sMsg = "9751=" & nFinalDestinationType & cFIX_DELIMITER & "9752=" & sFinalDestination & cFIX_DELIMITER & _
+            Return "9751=" & nFinalDestinationType & cFIX_DELIMITER & "9752=" & sFinalDestination & cFIX_DELIMITER & _
                         "94=0" & cFIX_DELIMITER & "164=" & sUniqueID & _
                         cFIX_DELIMITER & "147=" & sSubject & cFIX_DELIMITER & _
                         "58=" & sData & cFIX_DELIMITER & TIIf(nFinalDestinationType = CMessage.enuSendTo.enuAccount, "1=" & sFinalDestination & cFIX_DELIMITER, "")
 
-            Return sMsg
 
-
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, F_s_ERR_SOURCE)
+        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
             'if an error occured filtering the caught .net exception, process it here (standard throw/catch)
             'otherwise let the outer handler or finally block do the standard processing
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & F_s_ERR_SOURCE, False)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
         End Try
     End Function

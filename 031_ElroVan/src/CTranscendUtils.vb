@@ -13,7 +13,7 @@ Public Class CTranscendUtils
     ''' to Unknown rather than to the original value.
     ''' </summary>
     Public Shared Function SymbolTypeToString(ByVal nSymbolType As enuSymbolType) As String
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         ' The When filter runs before the catch. If it returns False, the exception goes on to the
         ' caller. If the exception is caught, the result was never assigned and the function
@@ -30,8 +30,8 @@ Public Class CTranscendUtils
                     SymbolTypeToString = ""
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -41,7 +41,7 @@ Public Class CTranscendUtils
     ''' Nothing argument compares as an empty string and falls to Unknown.
     ''' </summary>
     Public Shared Function SymbolTypeFromString(ByVal sSecurityType As String) As enuSymbolType
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case True
@@ -55,8 +55,8 @@ Public Class CTranscendUtils
                     SymbolTypeFromString = enuSymbolType.enuSymbolTypeInvalid
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -66,7 +66,7 @@ Public Class CTranscendUtils
     ''' including OA_NONE, becomes an empty string.
     ''' </summary>
     Public Shared Function OrderActionToString(ByVal nOrderAction As IOrder.enuOrderAction) As String
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case nOrderAction
@@ -82,8 +82,8 @@ Public Class CTranscendUtils
                     OrderActionToString = ""
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -92,7 +92,7 @@ Public Class CTranscendUtils
     ''' Text that is not one of the four words, including an empty string, gives OA_NONE.
     ''' </summary>
     Public Shared Function OrderActionFromString(ByVal sOrderDirection As String) As IOrder.enuOrderAction
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case True
@@ -108,8 +108,8 @@ Public Class CTranscendUtils
                     OrderActionFromString = IOrder.enuOrderAction.enuNoAction
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -119,7 +119,7 @@ Public Class CTranscendUtils
     ''' back into OT_NONE, not the original type.
     ''' </summary>
     Public Shared Function OrderTypeToChar(ByVal nOrderType As IOrder.enuOrderType) As Char
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case nOrderType
@@ -143,8 +143,8 @@ Public Class CTranscendUtils
                     OrderTypeToChar = " "
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -154,7 +154,7 @@ Public Class CTranscendUtils
     ''' "z" match the same as "Y" and "Z".
     ''' </summary>
     Public Shared Function OrderTypeFromChar(ByVal sOrderType As Char) As IOrder.enuOrderType
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case True
@@ -178,8 +178,8 @@ Public Class CTranscendUtils
                     OrderTypeFromChar = IOrder.enuOrderType.enuNoOrder
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -189,7 +189,7 @@ Public Class CTranscendUtils
     ''' DAY_PLUS or DAY_NB, are sent as a space.
     ''' </summary>
     Public Shared Function OrderTIFToChar(ByVal nOrderTIF As IOrder.enuTimeInForce) As Char
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case nOrderTIF
@@ -205,8 +205,8 @@ Public Class CTranscendUtils
                     OrderTIFToChar = " "
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -215,7 +215,7 @@ Public Class CTranscendUtils
     ''' A space or any other unknown character gives TIME_FORCE_NONE.
     ''' </summary>
     Public Shared Function OrderTIFFromChar(ByVal sOrderTIF As Char) As IOrder.enuTimeInForce
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case True
@@ -231,8 +231,8 @@ Public Class CTranscendUtils
                     OrderTIFFromChar = IOrder.enuTimeInForce.enuNone
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function
@@ -243,7 +243,7 @@ Public Class CTranscendUtils
     ''' as "3", give OE_Nothing.
     ''' </summary>
     Public Shared Function OrderEventFromString(ByVal sOrderStatus As String) As IOrder.enuOrderEvent
-        Dim sStatus As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Select Case True
@@ -274,8 +274,8 @@ Public Class CTranscendUtils
                     OrderEventFromString = IOrder.enuOrderEvent.enuOrderNotSubmitted
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStatus)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStatus, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
     End Function

@@ -28,6 +28,6 @@ Friend Module modConstants
 	Friend Const gnFIELD_EXCHANGE As String = "9756"
 	Friend Const gnFIELD_CUSTOMDATA As String = "9757"
 
-	' VTDEV-755 Set CultureInfo to en-US for all ToString calls.
+	' Set CultureInfo to en-US for all ToString calls.
 	Friend ReadOnly goUSCulture As New CultureInfo("en-US")
 End Module
