@@ -70,7 +70,7 @@ Public Class CBinaryData
 
     Public Property Type() As Byte
         Get
-            Return CType(mbyType, Byte)
+            Return mbyType
 
         End Get
 
@@ -446,9 +446,8 @@ Public Class CBinaryData
 
     Public Function GetDate(ByVal nId As Byte) As Date
         Dim d As Double = CType(mDataDate(nId), Double)
-        Dim dDate As Date = Date.FromOADate(d)
 
-        Return dDate
+        Return Date.FromOADate(d)
     End Function
 
     Public Function GetString(ByVal nId As Byte) As String

@@ -34,15 +34,15 @@ Public Class CNotificationData
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             moBrokerageDB = Nothing
 
             GC.SuppressFinalize(Me)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -51,7 +51,7 @@ Public Class CNotificationData
         Dim oNotification As IOrderNotification
         Dim oRS As dao.Recordset = Nothing
         Dim sSQL As String
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             ' With no database or no collection, the method returns before clearing, so the
@@ -95,9 +95,9 @@ Public Class CNotificationData
 
             oRS.Close()
             oRS = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
             If oRS IsNot Nothing Then
                 oRS.Close()
@@ -111,7 +111,7 @@ Public Class CNotificationData
     ''' here. Update and Remove do the same for their helpers.
     ''' </summary>
     Public Sub Insert(ByVal oNotification As IOrderNotification, ByVal bHistorical As Boolean)
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If moBrokerageDB Is Nothing Then Return
@@ -121,9 +121,9 @@ Public Class CNotificationData
             Else
                 InsertOpenNotification(oNotification)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -132,7 +132,7 @@ Public Class CNotificationData
     ''' one.
     ''' </summary>
     Public Sub Update(ByVal oNotification As IOrderNotification, ByVal bHistorical As Boolean)
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If moBrokerageDB Is Nothing Then Return
@@ -142,14 +142,14 @@ Public Class CNotificationData
             Else
                 UpdateOpenNotification(oNotification)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Sub Remove(ByVal oNotification As IOrderNotification, ByVal bHistorical As Boolean)
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If bHistorical Then
@@ -157,9 +157,9 @@ Public Class CNotificationData
             Else
                 RemoveOpenNotification(oNotification)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -169,7 +169,7 @@ Public Class CNotificationData
     ''' </summary>
     Public Sub RemoveAllByAccount(ByVal sAccountName As String)
         Dim oQuery As dao.QueryDef
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If moBrokerageDB Is Nothing Then Return
@@ -183,9 +183,9 @@ Public Class CNotificationData
             oQuery.Parameters("parBrokerage").Value = msBroker
             oQuery.Parameters("parAccountName").Value = sAccountName
             oQuery.Execute()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -195,7 +195,7 @@ Public Class CNotificationData
     ''' </summary>
     Public Sub RemoveAll()
         Dim oQuery As dao.QueryDef
-        Dim sProcName As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If moBrokerageDB Is Nothing Then Return
@@ -207,9 +207,9 @@ Public Class CNotificationData
             oQuery = moBrokerageDB.QueryDefs(HIST_NOTIFICATIONS_TABLE & QUERYDEF_DELETE_ALL)
             oQuery.Parameters("parBrokerage").Value = msBroker
             oQuery.Execute()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, _
-                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
+                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 

@@ -23,12 +23,12 @@ Public Class CPosition
     Private msUnderlyerExchange As String
     Private mnUnderlyerSymbolType As enuSymbolType
     Private mdPriceFactor As Double
-    Private mdMargin As Double 'VT6944 08/21/2013 - new field
+    Private mdMargin As Double
     Private mnPeriodicity As enuPeriodicity
     Private mnCompression As Short
     Private moOption As IOption
     Private msMemo As String
-    Private mnAdvisor As Integer 'VT4254 - Advisor
+    Private mnAdvisor As Integer
     Private mdEntryDate As Date
     Private mdExitDate As Date
     Private mdBarEntryDate As Date
@@ -46,7 +46,7 @@ Public Class CPosition
     Private mdCurrentCommission As Double
     Private mnBarsInTrade As Integer
 
-    ' #VT12602, VT12510 | This is a 2013 plugin enhancement
+    ' This is a 2013 plugin enhancement
     ' below a new attribute in position. Currently in Security Center we query the database at every single transaction which is very 
     ' expensive in terms of bandwidth and UI updates. 
     ' The flag will determine when to update the option chain and which option chain we should be working upon (position or config). 
@@ -431,7 +431,7 @@ Public Class CPosition
 
         ' Despite its name, this value is the number of fills that follow, not an upper bound.
         ' Zero or a negative value reads no fills.
-        nUBound = oReader.ReadInt32() 'VT2573
+        nUBound = oReader.ReadInt32()
         ' Fill fields must be read in this order: order number, date, action, type, quantity,
         ' price, commission, amount, multi-leg flag.
         For nIndex = 0 To nUBound - 1
@@ -444,7 +444,7 @@ Public Class CPosition
             oTransaction.dPrice = oReader.ReadDouble()
             oTransaction.dCommission = oReader.ReadDouble()
             oTransaction.dAmount = oReader.ReadDouble()
-            oTransaction.bMultiLeg = oReader.ReadBoolean() 'VT3817
+            oTransaction.bMultiLeg = oReader.ReadBoolean()
             ' AddTransaction re-sorts after each fill, so stored order follows dates, not
             ' stream order.
             Me.AddTransaction(oTransaction.sOrderNumber, oTransaction.dTransDate, oTransaction.nOrderAction, oTransaction.nOrderType, oTransaction.bMultiLeg, oTransaction.fQuantity, oTransaction.dPrice, oTransaction.dCommission, oTransaction.dFees, oTransaction.dAmount)
@@ -478,7 +478,7 @@ Public Class CPosition
         Else
             oTransaction.sOrderNumber = sOrderNumber
         End If
-        oTransaction.dTransDate = VelnoMex.CDBUtils.CleanDate(dTransDate) 'VT2931
+        oTransaction.dTransDate = VelnoMex.CDBUtils.CleanDate(dTransDate)
         oTransaction.nOrderAction = nOrderAction
         oTransaction.nOrderType = nOrderType
         oTransaction.bMultiLeg = bMultiLeg
@@ -515,7 +515,7 @@ Public Class CPosition
         Else
             oTransaction.sOrderNumber = sOrderNumber
         End If
-        oTransaction.dTransDate = VelnoMex.CDBUtils.CleanDate(dTransDate) 'VT2931
+        oTransaction.dTransDate = VelnoMex.CDBUtils.CleanDate(dTransDate)
         oTransaction.nOrderAction = nOrderAction
         oTransaction.nOrderType = nOrderType
         oTransaction.fQuantity = fQuantity
@@ -654,7 +654,6 @@ Public Class CPosition
         End Set
     End Property
 
-    'BEGIN VT6944 08/21/2013 - new field
     Private Property Margin() As Double Implements IPosition.Margin
         Get
             Margin = mdMargin
@@ -663,7 +662,6 @@ Public Class CPosition
             mdMargin = value
         End Set
     End Property
-    'END VT6944 08/21/2013 - new field
 
     Private Property Periodicity() As enuPeriodicity Implements IPosition.Periodicity
         Get
@@ -707,7 +705,6 @@ Public Class CPosition
         End Set
     End Property
 
-    'BEGIN VT4254 - Advisor
     Private Property Advisor() As Integer Implements IPosition.Advisor
         Get
             Advisor = mnAdvisor
@@ -716,7 +713,6 @@ Public Class CPosition
             mnAdvisor = Value
         End Set
     End Property
-    'END VT4254 - Advisor
 
     'Position Values
     Private Property EntryDate() As Date Implements IPosition.EntryDate
@@ -744,7 +740,7 @@ Public Class CPosition
         Set(ByVal Value As Date)
             ' Bar dates pass through CleanDate, unlike EntryDate and ExitDate, which are
             ' stored as given.
-            mdBarEntryDate = VelnoMex.CDBUtils.CleanDate(Value)  'VT2931
+            mdBarEntryDate = VelnoMex.CDBUtils.CleanDate(Value)
         End Set
     End Property
 
@@ -753,7 +749,7 @@ Public Class CPosition
             BarExitDate = mdBarExitDate
         End Get
         Set(ByVal Value As Date)
-            mdBarExitDate = VelnoMex.CDBUtils.CleanDate(Value)  'VT2931
+            mdBarExitDate = VelnoMex.CDBUtils.CleanDate(Value)
         End Set
     End Property
 

@@ -68,11 +68,9 @@ Public Class CPositionHistoryList
 
     Private Function IPositionHistoryList_PositionsByAccount(ByVal sAccountName As String) As IPosition() Implements IPositionHistoryList.PositionsByAccount
 
-        Dim ahistPosition() As IPosition = {}
         ' The noon time literal is the "no date" value, and the overload below then skips the
         ' closing-date filter.
-        ahistPosition = DirectCast(IPositionHistoryList_PositionsByAccount(sAccountName, #12:00:00 PM#), IPosition())
-        Return ahistPosition
+        Return DirectCast(IPositionHistoryList_PositionsByAccount(sAccountName, #12:00:00 PM#), IPosition())
 
     End Function
 
@@ -143,9 +141,7 @@ Public Class CPositionHistoryList
 
     Private ReadOnly Property PositionsByDate(ByVal dClosedDate As Date) As IPosition() Implements IPositionHistoryList.Positions
         Get
-            Dim aPositions() As IPosition
-            aPositions = GetPositionsByDate(dClosedDate, Me)
-            Return aPositions
+            Return GetPositionsByDate(dClosedDate, Me)
         End Get
     End Property
 
