@@ -17,7 +17,7 @@ Public Class CAppConfig
 	''' <param name="sDefValue">What if not there</param>
 	Public Shared Function GetString(ByVal sSection As String, ByVal sItem As String, ByVal sDefValue As String) As String
 
-		Dim sRtnValue As String = String.Empty
+		Dim sNativeInfo As String = String.Empty
 
 		Try
 
@@ -41,11 +41,11 @@ Public Class CAppConfig
 				Return szRtn
 			End If
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sRtnValue)
+		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeInfo)
 			' The Catch runs only when FilterNativeException returns True; otherwise the exception
 			' propagates. After logging, the function returns
 			' sDefValue.
-			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sRtnValue, False)
+			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			Return sDefValue
 		End Try
 

@@ -368,7 +368,7 @@ Partial Public Class CMWUtils
             ReplaceChar(sStr, ":", "", CompareMethod.Binary, False)
             ReplaceChar(sStr, "?", "", CompareMethod.Binary, False)
             ReplaceChar(sStr, "*", "", CompareMethod.Binary, False)
-            ReplaceChar(sStr, Chr(34), "", CompareMethod.Binary, False)
+            ReplaceChar(sStr, ControlChars.Quote, "", CompareMethod.Binary, False)
             ReplaceChar(sStr, "<", "", CompareMethod.Binary, False)
             ReplaceChar(sStr, ">", "", CompareMethod.Binary, False)
             ReplaceChar(sStr, "|", "", CompareMethod.Binary, False)
@@ -425,9 +425,7 @@ Partial Public Class CMWUtils
     Public Shared Function FixDate(ByVal dDate As Date) As Date
         Dim sNativeInfo As String = String.Empty
         Try
-            Dim dOut As Date
-            dOut = New Date(dDate.Year, dDate.Month, dDate.Day, dDate.Hour, dDate.Minute, dDate.Second)
-            Return dOut
+            Return New Date(dDate.Year, dDate.Month, dDate.Day, dDate.Hour, dDate.Minute, dDate.Second)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

@@ -185,8 +185,8 @@ Public Class CNSException
     ''' </summary>
     Public Overloads Overrides Function ToString() As String
         Dim sRet As String
-        sRet = CStr(String.Format("{0},{1},{2},{3},{4},{5}", _
-            Me.Source, Me.mnClass, Me.mnCategory, Me.mnErrorCode, vbCrLf, MyBase.ToString))
+        sRet = String.Format("{0},{1},{2},{3},{4},{5}", _
+            Me.Source, Me.mnClass, Me.mnCategory, Me.mnErrorCode, vbCrLf, MyBase.ToString)
         Return sRet.Replace(",", ";")
     End Function
 

@@ -533,14 +533,14 @@ End Enum
                 ' Sign and magnitude are stored apart, so magnitudes 0 to 255 come back whole.
                 ' Larger ones lose their high bits, so 300 reads back as 44.
                 If nHeight < 0 Then
-                    nAbsHeight = -CShort(nHeight)
+                    nAbsHeight = -nHeight
                     byHeightSign = &H80
                 Else
                     nAbsHeight = nHeight
                 End If
 
                 If nTrailHeight < 0 Then
-                    nAbsTrailHeight = -CShort(nTrailHeight)
+                    nAbsTrailHeight = -nTrailHeight
                     byTrailHeightSign = &H80
                 Else
                     nAbsTrailHeight = nTrailHeight
@@ -625,14 +625,14 @@ End Enum
 
             Try
                 If tyGeometry.nHeight < 0 Then
-                    nAbsHeight = -CShort(tyGeometry.nHeight)
+                    nAbsHeight = -tyGeometry.nHeight
                     byHeightSign = &H80
                 Else
                     nAbsHeight = tyGeometry.nHeight
                 End If
 
                 If tyGeometry.nTrailHeight < 0 Then
-                    nAbsTrailHeight = -CShort(tyGeometry.nTrailHeight)
+                    nAbsTrailHeight = -tyGeometry.nTrailHeight
                     byTrailHeightSign = &H80
                 Else
                     nAbsTrailHeight = tyGeometry.nTrailHeight
@@ -707,14 +707,14 @@ End Enum
 
             Try
                 If nHeight < 0 Then
-                    nAbsHeight = -CShort(nHeight)
+                    nAbsHeight = -nHeight
                     byHeightSign = &H80
                 Else
                     nAbsHeight = nHeight
                 End If
 
                 If nTrailHeight < 0 Then
-                    nAbsTrailHeight = -CShort(nTrailHeight)
+                    nAbsTrailHeight = -nTrailHeight
                     byTrailHeightSign = &H80
                 Else
                     nAbsTrailHeight = nTrailHeight
