@@ -14,7 +14,7 @@ Public Class CStops_PositionFixedLoss
 
     Public Overrides ReadOnly Property Summary() As String
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Select Case mnUnit
@@ -34,15 +34,15 @@ Public Class CStops_PositionFixedLoss
                         Summary = "Position Fixed Loss Stop with a stop of " & mafParamValue(0).ToString() & "."
 
                 End Select
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 ' Only parameter 0, the stop size, may be adjusted; parameters 1 and 2 are fixed.
@@ -51,26 +51,26 @@ Public Class CStops_PositionFixedLoss
                 Else
                     ParamAdjustable = False
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides ReadOnly Property PositionBased() As Boolean
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 PositionBased = True ' Is Position Based?
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Public Overrides Sub CalculateExit(ByVal bLong As Boolean, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal fEntryValue As Single, ByVal bCloseThruStop As Boolean, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByVal aoPositions() As CPositionInfo, ByRef tExitInfo As INSStops.TypeExitInfo)
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim afStopLevels() As Single
         Dim colPositions As List(Of CPositionInfo)
@@ -89,13 +89,13 @@ Public Class CStops_PositionFixedLoss
             End If
 
             CalculateExitEx(bLong, oDP, oIndicators, lEntryRec, fEntryValue, bCloseThruStop, anLongAdvisor, anShortAdvisor, colPositions, tExitInfo, afStopLevels)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides Sub Plot(ByVal oDP As CNSDPBase, ByVal oSignals As CSignalsBase, ByVal oIndicators As CIndicatorLibBase, ByVal oPlot As CSystemPlotBase, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short)
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim afStopLevels() As Single
         Dim aafLineX()() As Single
@@ -146,8 +146,8 @@ Public Class CStops_PositionFixedLoss
             Loop
 
             modPlotting.PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, aafLineX, aafLineY, anLinePoints, anLineFlags, nLineCount, manLineColor, manLineStyle, manLineWidth)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Public Class CStops_PositionFixedLoss
     End Sub
 
     Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean, ByVal aoPositions() As CPositionInfo)
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Dim fOffset As Single
         Dim dblPositionValue As Double
@@ -337,8 +337,8 @@ Public Class CStops_PositionFixedLoss
             fOffset = CSng(VelnoMex.CTradeStats.PositionValueAtEntry(colPositions) - dblPositionValue)
 
             mafParamValue(0) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffset)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSummary)
-            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSummary, False)
+        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 

@@ -250,7 +250,7 @@ Public Class CStops_PositionFixedProfit
         Next
 
 
-        'SI05236: Calculations already take place on the day after the entry.  Therefore,
+        'Calculations already take place on the day after the entry.  Therefore,
         '         the lEntryPrice and lEntryRec have to be adjusted.
         'Determine initial profit level
         If lEntryRec = oDP.NumRec - 1 Then
@@ -303,7 +303,7 @@ Public Class CStops_PositionFixedProfit
             ' level where the first call passed a close. Without futures, the level found at entry
             ' holds for the whole trade.
             If bHasFutures Then
-                'SI05299: Calculate new profit level based on new position value.
+                'Calculate new profit level based on new position value.
                 If Not PositionValueToPrice(fOffset, colPositions, oDP, lBar, tExitInfo.fNextProfitLevel, True, fPriceAtProfitLevel, bPosDirection) Then Exit Sub
                 fPriceAtProfitLevel = RoundLevel(fPriceAtProfitLevel, oDP.TickSize)
                 tExitInfo.fCurrentProfitLevel = fPriceAtProfitLevel

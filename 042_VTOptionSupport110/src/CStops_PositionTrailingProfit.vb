@@ -18,7 +18,7 @@ Public Class CStops_PositionTrailingProfit
 
     Public Overrides ReadOnly Property Summary() As String
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Dim sPriceUnit As String, sArg1 As String, sArg2 As String
@@ -44,8 +44,8 @@ Public Class CStops_PositionTrailingProfit
                 sArg2 = mafParamValue(1).ToString
 
                 Return "Position Trailing Profit Stop with a threshold of " & sArg1 & sPriceUnit & ", and a stop of " & sArg2 & sPriceUnit & "."
-            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -53,25 +53,25 @@ Public Class CStops_PositionTrailingProfit
 
     Public Overrides ReadOnly Property PositionBased() As Boolean
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 Return True
-            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
             End Try
         End Get
     End Property
 
     Default Public Overrides ReadOnly Property ParamAdjustable(ByVal nParamIndex As Integer) As Boolean
         Get
-            Dim sSummary As String = String.Empty
+            Dim sNativeInfo As String = String.Empty
 
             Try
                 ' Only the threshold, parameter 0, is adjustable.
                 Return nParamIndex = 0
-            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+            Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
             End Try
         End Get
     End Property
@@ -90,7 +90,7 @@ Public Class CStops_PositionTrailingProfit
                                               ByRef tExitInfo As INSStops.TypeExitInfo _
                                               )
 
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afStopLevels() As Single
@@ -107,8 +107,8 @@ Public Class CStops_PositionTrailingProfit
             End If
 
             CalculateExitEx(bLong, oDP, oIndicators, lEntryRec, fEntryValue, bCloseThruStop, anLongAdvisor, anShortAdvisor, colPositions, tExitInfo, afStopLevels)
-        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
 
@@ -120,7 +120,7 @@ Public Class CStops_PositionTrailingProfit
                                 ByVal anLongAdvisor() As Short, _
                                 ByVal anShortAdvisor() As Short _
                                 )
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             Dim afStopLevels() As Single
@@ -166,8 +166,8 @@ Public Class CStops_PositionTrailingProfit
             End While
 
             PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, afXs, afYs, alColors, aafStyles, lPlotMode, manLineColor, manLineStyle, manLineWidth)
-        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
 
@@ -380,7 +380,7 @@ GetProfit:
 
 
     Public Overrides Sub CalculateThreshold(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean, ByVal aoPositions() As CPositionInfo)
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If aoPositions Is Nothing Then Exit Sub
@@ -397,13 +397,13 @@ GetProfit:
             ' minus 1000 gives 400 before unit conversion.
             fThresholdValue = dPositionValue - CTradeStats.PositionValueAtEntry(colPositions)
             mafParamValue(0) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fThresholdValue, 0)
-        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
 
     Public Overrides Sub CalculateParam(ByVal fEntryValue As Single, ByRef fStopLevel As Single, ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal lEntryRec As Integer, ByVal lEndRec As Integer, ByVal bLong As Boolean, ByVal aoPositions() As CPositionInfo)
-        Dim sSummary As String = String.Empty
+        Dim sNativeInfo As String = String.Empty
 
         Try
             If lEntryRec <= 0 Then Exit Sub
@@ -420,8 +420,8 @@ GetProfit:
             Dim fOffsetValue As Single = CTradeStats.PositionValueAtEntry(colPositions) - dPositionValue
             mafParamValue(1) = CalculateParamFromOffset(colPositions, oDP, lEntryRec, fOffsetValue, 1)
 
-        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSummary)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSummary, False)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
 
