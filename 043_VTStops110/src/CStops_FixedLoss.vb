@@ -58,7 +58,6 @@ Public Class CStops_FixedLoss : Inherits CStopBase
         '   if ATR is not valid.
 
 
-        Dim fStopBefore As Single
         Dim fStopAdj As Single
         Dim fStopDiff As Single
 
@@ -95,9 +94,7 @@ Public Class CStops_FixedLoss : Inherits CStopBase
         ' tick size. For example, entry 100, ATR 2 and a size of 1.5 give a distance of 3, so the
         ' stop is 97 long or 103 short. CSng is needed because IIf returns Object under Option
         ' Strict.
-        fStopBefore = RoundLevel(fEntryValue + CSng(IIf(bLong, -fStopDiff, fStopDiff)), oDP.TickSize)
-
-        Return fStopBefore
+        Return RoundLevel(fEntryValue + CSng(IIf(bLong, -fStopDiff, fStopDiff)), oDP.TickSize)
     End Function
 
     Public Overrides Sub Plot(ByVal oDP As ZenveLor.CNSDPBase, ByVal oSignals As ZenveLor.CSignalsBase, ByVal oIndicators As ZenveLor.CIndicatorLibBase, ByVal oPlot As ZenveLor.CSystemPlotBase, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short)

@@ -283,7 +283,7 @@ Public Class CStops_MovingAvg
             afLow = oDP.ArrLow
         End If
 
-        Dim val, ret As Single
+        Dim val As Single
         For i As Integer = lEntry To lEnd
             If bLong Then
                 If afHigh(i - 1) >= afMov(i) Then bActive = True : Exit For
@@ -297,8 +297,7 @@ Public Class CStops_MovingAvg
         Else
             val = afMov(lEntry)
         End If
-        ret = IIf(bLong, val - fStopLevel, fStopLevel - val)
-        Return ret
+        Return IIf(bLong, val - fStopLevel, fStopLevel - val)
     End Function
 
     ''' <summary>

@@ -52,11 +52,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
     ''' stop on the other side of entry gives a negative result.
     ''' </summary>
     Private Function GetCushion(ByVal lEntry As Integer, ByVal lEnd As Integer, ByRef fEntryValue As Single, ByVal fStopLevel As Single, ByVal bLong As Boolean) As Single
-        Dim fCushion As Single
-
-        fCushion = CType(IIf(bLong, fEntryValue - fStopLevel, fStopLevel - fEntryValue), Single)
-
-        Return fCushion
+        Return CType(IIf(bLong, fEntryValue - fStopLevel, fStopLevel - fEntryValue), Single)
 
     End Function
 
@@ -236,7 +232,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
             fStopAmt = GetStop(oDP, lEntryRec, fEntryValue, mafParamValue(0))
 
             If bLong Then
-                fNewLossLevel = CSng(fEntryValue - fStopAmt)
+                fNewLossLevel = fEntryValue - fStopAmt
                 ' With a long entry at 100 and a distance of 5, the starting stop is 95, rounded
                 ' to tick size.
                 tExitInfo.fCurrentLossLevel = RoundLevel(fNewLossLevel, oDP.TickSize())
@@ -266,7 +262,7 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
                     End If
                 Next lRec
             Else
-                fNewLossLevel = CSng(fEntryValue + fStopAmt)
+                fNewLossLevel = fEntryValue + fStopAmt
                 tExitInfo.fCurrentLossLevel = RoundLevel(fNewLossLevel, oDP.TickSize())
                 tExitInfo.fNextLossLevel = tExitInfo.fCurrentLossLevel
 
@@ -452,9 +448,9 @@ Public Class CStops_SimpleTrailingProfit : Inherits CStopBase
                 ' This is the same starting level as CalculateExitEx: below entry for a long,
                 ' above for a short, rounded to tick size.
                 If bLong Then
-                    fNewLossLevel = CSng(lEntryPrice - fStopPriceAmt)
+                    fNewLossLevel = lEntryPrice - fStopPriceAmt
                 Else
-                    fNewLossLevel = CSng(lEntryPrice + fStopPriceAmt)
+                    fNewLossLevel = lEntryPrice + fStopPriceAmt
                 End If
 
                 Dim fStopLevel As Single = RoundLevel(fNewLossLevel, oDP.TickSize())
