@@ -291,7 +291,7 @@ Class CTrendLine
 		Dim lBars As Integer
 		Dim lIndex As Integer
 		Dim adblSum(4) As Double
-		Dim alngT(4) As Double
+		Dim adblSumT(4) As Double
 		Dim adblAvgY(2) As Double
 		Dim adblSumY(2) As Double
 		Dim adblAvgXY(2) As Double
@@ -309,10 +309,10 @@ Class CTrendLine
 				dblDenom = dblDenom + 1
 				
 				dblT = lBars
-				alngT(1) = alngT(1) + dblT
-				alngT(2) = alngT(2) + dblT * dblT
-				alngT(3) = alngT(3) + dblT * dblT * dblT
-				alngT(4) = alngT(4) + dblT * dblT * dblT * dblT
+				adblSumT(1) = adblSumT(1) + dblT
+				adblSumT(2) = adblSumT(2) + dblT * dblT
+				adblSumT(3) = adblSumT(3) + dblT * dblT * dblT
+				adblSumT(4) = adblSumT(4) + dblT * dblT * dblT * dblT
 				
 				adblSumY(enuPolyOrder.enuLINE) = adblSumY(enuPolyOrder.enuLINE) + afData(lIndex)
 				adblSumY(enuPolyOrder.enuQUAD) = adblSumY(enuPolyOrder.enuQUAD) + afData(lIndex) ^ 2
@@ -329,10 +329,10 @@ Class CTrendLine
 				
 				dblInvDenom = 1 / dblDenom
 				
-				adblSum(enuPolyOrder.enuLINE) = alngT(enuPolyOrder.enuLINE) * dblInvDenom
-				adblSum(enuPolyOrder.enuQUAD) = alngT(enuPolyOrder.enuQUAD) * dblInvDenom
-				adblSum(3) = alngT(3) * dblInvDenom
-				adblSum(4) = alngT(4) * dblInvDenom
+				adblSum(enuPolyOrder.enuLINE) = adblSumT(enuPolyOrder.enuLINE) * dblInvDenom
+				adblSum(enuPolyOrder.enuQUAD) = adblSumT(enuPolyOrder.enuQUAD) * dblInvDenom
+				adblSum(3) = adblSumT(3) * dblInvDenom
+				adblSum(4) = adblSumT(4) * dblInvDenom
 				
 				adblAvgY(1) = adblSumY(1) * dblInvDenom
 				adblAvgY(2) = adblSumY(2) * dblInvDenom
