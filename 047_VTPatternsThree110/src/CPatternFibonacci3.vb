@@ -453,7 +453,7 @@ Public Class CPatternFibonacci3
             afLow = oDP.ArrLow
 
             ' Style slot 1 draws bullish patterns and slot 0 everything else.
-            nLineIndex = IIf(tResult.nDirection = 1, 1, 0)
+            nLineIndex = IIf(tResult.nDirection = enuSignalSign.enuLong, 1, 0)
 
             ' The levels are recomputed from the stored start and end records rather than carried
             ' over from detection.
@@ -498,12 +498,12 @@ Public Class CPatternFibonacci3
         atResults(nNumPatterns).dEndDate = dEndDate
         atResults(nNumPatterns).dFormDate = dEndDate
         ' Any direction other than 1 is stored as -1.
-        If nDirection = 1 Then
-            atResults(nNumPatterns).nDirection = 1
+        If nDirection = enuSignalSign.enuLong Then
+            atResults(nNumPatterns).nDirection = enuSignalSign.enuLong
         Else
-            atResults(nNumPatterns).nDirection = -1
+            atResults(nNumPatterns).nDirection = enuSignalSign.enuShort
         End If
-        atResults(nNumPatterns).nType = 1
+        atResults(nNumPatterns).nType = enuPatternType.enuPatternFormed
         ' FindAllPatterns reads this layout by index: 0 length, 1 pivot position, 2 height, 3
         ' ratio.
         atResults(nNumPatterns).afMeasurements(0) = nLength

@@ -950,10 +950,10 @@ Public Class CPatternTrendlines3
 
         ElseIf oTL.Type = enuPatternType.enuPatternExpired Then
             sType = "EXP"
-            nDirection = 0
+            nDirection = enuSignalSign.enuNone
         Else
             sType = "TLF"
-            nDirection = 0
+            nDirection = enuSignalSign.enuNone
             ' A forming line has no break yet, so it is treated as running to the last record for
             ' the gap scan and the drawing.
             oTL.IndexBreakBounce = oTLData.NumRec - 1
