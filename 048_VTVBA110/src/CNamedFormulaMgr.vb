@@ -551,7 +551,6 @@ Public Class CNamedFormulaMgr
     End Function
 
     Private Function GetFilePath(ByVal sFormulaName As String) As String
-        Dim sRtn As String
         Dim sPath As String
 
         'If the module folder does not exists, then create one first
@@ -559,9 +558,7 @@ Public Class CNamedFormulaMgr
         If Not DirectoryExists(sPath) Then IO.Directory.CreateDirectory(sPath)
 
         'Construct full path
-        sRtn = sPath & "\" & sFormulaName & ".txt"
-
-        Return sRtn
+        Return sPath & "\" & sFormulaName & ".txt"
     End Function
 
     '****************************************************************************

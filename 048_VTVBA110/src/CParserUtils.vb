@@ -1509,11 +1509,7 @@ next0:
    ''' "Array.Copy(a, b, b.Length)".
    ''' </summary>
    Friend Function CopyArray(ByVal sSource As String, ByVal sDest As String) As String
-      Dim s As String = ""
-
-      s = "ReDim " & sDest & "(" & sSource & ".Length - 1)" & vbCrLf & "Array.Copy(" & sSource & ", " & sDest & ", " & sDest & ".Length)" & vbCrLf
-
-      Return s
+      Return "ReDim " & sDest & "(" & sSource & ".Length - 1)" & vbCrLf & "Array.Copy(" & sSource & ", " & sDest & ", " & sDest & ".Length)" & vbCrLf
 
    End Function
 
@@ -2810,7 +2806,7 @@ ett:
 
    ''////////// returns the line number of the end of the block started by sKey
    Friend Function GetEndLineForInequation(ByVal sKey As String, ByVal sline As String, ByVal nInit As Integer, ByVal sLoopVar As String, ByVal nLineNum As Integer) As Integer
-      Dim oS As New Stack, i, z As Integer
+      Dim oS As New Stack, i As Integer
       Dim sString, sLine0 As String
       Dim sConv As String = FindFnCallByInternalVariable(sline)
 
@@ -2851,8 +2847,7 @@ ett:
                   oS.Pop()
 
                   If oS.Count = 0 Then
-                     z = CInt(moSortedOriFile.GetKey(i))
-                     Return z
+                     Return CInt(moSortedOriFile.GetKey(i))
 
                   End If
 

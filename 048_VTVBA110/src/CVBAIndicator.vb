@@ -160,7 +160,7 @@ Public NotInheritable Class CVBAIndicator
       ' A parameter that already exists for this ID and name keeps its current value. The fixed
       ' value given here is only the initial default.
       If IsParameterInitialized(nParamID, sName, Me) Then Exit Sub
-      InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
+      InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
       modOTError.LogError(exThis, Err.Number, Err.Description, exThis.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack)
@@ -195,7 +195,7 @@ Public NotInheritable Class CVBAIndicator
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
       ' The fixed value is only set the first time. Display limits are reapplied on every call, so
       ' later script values replace earlier ones.
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
       InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
     Catch exThis As Exception When _
           modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
@@ -234,7 +234,7 @@ Public NotInheritable Class CVBAIndicator
     Dim sNativeStack As String = String.Empty
     Try
       Dim bInitialized As Boolean = IsParameterInitialized(nParamID, sName, Me)
-      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, CSng(fFixed))
+      If Not bInitialized Then InitializeParameters(nParamID, sName, enuParamType.enuParamTypeFloat, fFixed)
       InitializeParameterDisplaySettings(nParamID, fDisplayMin, fDisplayMax)
       ' The optimisation range and flag are also reapplied on every call, unlike the fixed value.
       InitializeOptimization(nParamID, fMin, fMax, fIncrement, bOptimize)

@@ -2218,8 +2218,7 @@ Public Class CIDE
 
         Try
 
-            Dim sProgID As String = GetVBAProgID(sPath, DetermineScriptType(sPath))
-            Return sProgID
+            Return GetVBAProgID(sPath, DetermineScriptType(sPath))
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFilter, False)
@@ -3325,9 +3324,7 @@ Public Class CIDE
         'droplet starts right after "\VBA" in the file path
         Dim sDroplet = sFullPath.Substring(nFirstBackSlashLastIndex + VBA_DIRECTORY.Length, nLastBackSlash - nFirstBackSlashLastIndex - VBA_DIRECTORY.Length)
         'get the parsed file path by replacing droplet with Temp folder
-        Dim sParsedPath = sFullPath.Replace(sDroplet, VBA_TEMPDIRECTORY)
-
-        Return sParsedPath
+        Return sFullPath.Replace(sDroplet, VBA_TEMPDIRECTORY)
 
     End Function
 

@@ -1133,7 +1133,7 @@ Public Class frmIDE
     Friend Sub AddFileToTree(ByVal sPath As String, ByVal bAdd As Boolean, ByVal bSelectNode As Boolean)
         Dim nScriptType As enumVBAScriptType
         Dim oNode As TreeNode = Nothing
-        Dim nnn As TreeNode
+        Dim oDirNode As TreeNode
         Dim sFile As String
         Dim sDirectory As String
 
@@ -1142,12 +1142,12 @@ Public Class frmIDE
         sDirectory = System.IO.Path.GetDirectoryName(sPath)
         sDirectory = System.IO.Path.GetFileName(sDirectory)
 
-        For Each nnn In TreeView1.Nodes
-            If StrComp(nnn.Text, sDirectory, CompareMethod.Text) = 0 Then
+        For Each oDirNode In TreeView1.Nodes
+            If StrComp(oDirNode.Text, sDirectory, CompareMethod.Text) = 0 Then
                 If bAdd Then
-                    oNode = nnn.Nodes.Add(sFile)
+                    oNode = oDirNode.Nodes.Add(sFile)
                 Else
-                    For Each oNode In nnn.Nodes
+                    For Each oNode In oDirNode.Nodes
                         If StrComp(oNode.Text, sFile, CompareMethod.Text) = 0 Then
                             Exit For
                         End If
@@ -1158,7 +1158,7 @@ Public Class frmIDE
                 End If
                 Exit Sub
             End If
-        Next nnn
+        Next oDirNode
 
         ' Outside debug mode, a file whose folder has no root node is not shown.
         If gbDebug Then
@@ -1172,16 +1172,16 @@ Public Class frmIDE
                 End If
                 oNode = oNode.Nodes.Add(sDirectory)
             ElseIf nScriptType = enumVBAScriptType.enuBoolFunc Or nScriptType = enumVBAScriptType.enuFloatFunc Then
-                nnn = FindNode(TreeView1.Nodes, "Strategies")
-                If nnn Is Nothing Then
-                    nnn = TreeView1.Nodes.Add("Strategies")
+                oDirNode = FindNode(TreeView1.Nodes, "Strategies")
+                If oDirNode Is Nothing Then
+                    oDirNode = TreeView1.Nodes.Add("Strategies")
                 End If
                 Dim sDir As String
                 ' The grandparent folder name is used, e.g. "...\S1\Sub\f.txt" groups under "S1".
                 sDir = System.IO.Path.GetFileName(System.IO.Path.GetDirectoryName(System.IO.Path.GetDirectoryName(sPath)))
-                oNode = FindNode(nnn.Nodes, sDir)
+                oNode = FindNode(oDirNode.Nodes, sDir)
                 If oNode Is Nothing Then
-                    oNode = nnn.Nodes.Add(sDir)
+                    oNode = oDirNode.Nodes.Add(sDir)
                 End If
             Else
                 oNode = TreeView1.Nodes.Add(sDirectory)
@@ -1205,8 +1205,8 @@ Public Class frmIDE
         Return Nothing
     End Function
     Private Sub RemoveFileFromTree(ByVal sPath As String)
-        Dim nnn As TreeNode
-        Dim ooo As TreeNode
+        Dim oDirNode As TreeNode
+        Dim oFileNode As TreeNode
         Dim sFile As String
         Dim sDirectory As String
 
@@ -1217,16 +1217,16 @@ Public Class frmIDE
         ' The name leaves moFilePathTable first, so CreateNewFile accepts it again as unique.
         moFilePathTable.Remove(sFile)
 
-        For Each nnn In TreeView1.Nodes
-            If StrComp(nnn.Text, sDirectory, CompareMethod.Text) = 0 Then
-                For Each ooo In nnn.Nodes
-                    If StrComp(ooo.Text, sFile, CompareMethod.Text) = 0 Then
-                        TreeView1.Nodes.Remove(ooo)
+        For Each oDirNode In TreeView1.Nodes
+            If StrComp(oDirNode.Text, sDirectory, CompareMethod.Text) = 0 Then
+                For Each oFileNode In oDirNode.Nodes
+                    If StrComp(oFileNode.Text, sFile, CompareMethod.Text) = 0 Then
+                        TreeView1.Nodes.Remove(oFileNode)
                         Exit Sub
                     End If
-                Next ooo
+                Next oFileNode
             End If
-        Next nnn
+        Next oDirNode
     End Sub
     Private Sub SelectFirstAvailableScript()
         Dim oFirstNode As TreeNode
