@@ -124,7 +124,6 @@ Module modPatternSystemUtils
     ''' </summary>
     Private Function IsSignal(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal nMinLength As Integer, ByVal nMaxlength As Integer, ByVal nPatternPower As enuPatternPower, ByVal tPattern As CPatternBase.TypePatternResult, ByVal oPattern As CPatternBase, ByVal sPatternCode As String, ByVal nTerm As enuPatternTerm) As Boolean
 
-        Dim bHasSignal As Boolean
         ' Bars from start to end, not counting the start bar: start 100 and end 102 give 2.
         Dim nPatternLength As Integer = nEndRec - nStartRec
         Dim bWithinLength As Boolean
@@ -139,9 +138,7 @@ Module modPatternSystemUtils
 
         bWithinTerm = WithinTerm(nEndRec - nStartRec, nTerm)
 
-        bHasSignal = ((bWithinLength AndAlso tPattern.nType = CPatternBase.enuPatternType.enuPatternConfirm AndAlso tPattern.nStrength >= nPatternPower) AndAlso bHasPatternCode AndAlso bWithinTerm)
-
-        Return bHasSignal
+        Return ((bWithinLength AndAlso tPattern.nType = CPatternBase.enuPatternType.enuPatternConfirm AndAlso tPattern.nStrength >= nPatternPower) AndAlso bHasPatternCode AndAlso bWithinTerm)
 
     End Function
 
