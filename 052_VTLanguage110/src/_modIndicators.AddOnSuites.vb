@@ -243,7 +243,7 @@ Partial Public Module _modIndicators
             indiBase = CType(gdelCreatePlottable(sIndTypeName), CIndicatorBase)
             'Set the parameters to match argument values
             For nParam = 0 To indiBase.NumParameters - 1
-                indiBase.ParameterValue(nParam) = CType(afParams(nParam), Single)
+                indiBase.ParameterValue(nParam) = afParams(nParam)
             Next
             ' This runs after the numeric loop, so the reference symbol is the last write to slot
             ' 3, after the placeholder zero.
@@ -313,7 +313,7 @@ Partial Public Module _modIndicators
             indiBase = CType(gdelCreatePlottable(sIndTypeName), CIndicatorBase)
             'Set the parameters to match argument values
             For nParam = 0 To indiBase.NumParameters - 1
-                indiBase.ParameterValue(nParam) = CType(afParams(nParam), Single)
+                indiBase.ParameterValue(nParam) = afParams(nParam)
             Next
             ' This is set after the numeric loop, so the placeholder zero in slot 1 is written
             ' first.
@@ -401,7 +401,7 @@ Partial Public Module _modIndicators
             indiBase = CType(gdelCreatePlottable(sIndTypeName), CIndicatorBase)
             'Set the parameters to match argument values
             For nParam = 0 To indiBase.NumParameters - 1
-                indiBase.ParameterValue(nParam) = CType(afParams(nParam), Single)
+                indiBase.ParameterValue(nParam) = afParams(nParam)
             Next
             ' This is set after the numeric loop, so the placeholder zero in slot 2 is written
             ' first.
@@ -451,7 +451,7 @@ Partial Public Module _modIndicators
             indiBase = CType(gdelCreatePlottable(sIndTypeName), CIndicatorBase)
             'Set the parameters to match argument values
             For nParam = 0 To indiBase.NumParameters - 1
-                indiBase.ParameterValue(nParam) = CType(afParams(nParam), Single)
+                indiBase.ParameterValue(nParam) = afParams(nParam)
             Next
             ' This is set after the numeric loop, so the placeholder zero in slot 1 is written
             ' first.
