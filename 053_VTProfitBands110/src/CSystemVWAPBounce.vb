@@ -258,7 +258,7 @@ Public Class CSystemVWAPBounce
     ''' </summary>
     Friend Function TestVWAPLevel(ByVal bLong As Boolean, ByVal fVWAPLevel As Single, ByVal oDP As CNSDPBase, ByVal fCushionSize As Single, ByVal fTriggerDistance As Single, ByVal fAnchorSize As Single, ByVal nAnchorLookback As Integer, ByVal nTriggerTime As Integer, ByVal nATRPeriod As Integer, ByVal bBreakOutSystem As Boolean, ByVal fARMLevel As Single, ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByRef anARMRec() As Integer, ByRef anSignalRec() As Integer, ByRef afTrigger() As Single, ByRef afCushionValue() As Single, ByRef fARMValue As Single, ByVal bReversalSystem As Boolean) As Boolean
 
-        '0985-#6 ROOM FOR 10 EVENTS; THE ARRAYS GROW WHEN FULL
+        'ROOM FOR 10 EVENTS; THE ARRAYS GROW WHEN FULL
         ReDim anARMRec(0 To 10)
         ReDim anSignalRec(0 To 10)
         ReDim afTrigger(0 To 10)
@@ -464,7 +464,7 @@ Public Class CSystemVWAPBounce
     ''' up to nTriggerTime + 1 bars. The signal can fall on the crossing bar itself.
     ''' </summary>
     Friend Function IsPriceAcrossTrigger(ByVal bLong As Boolean, ByVal fTrigger As Single, ByVal oDP As CNSDPBase, ByVal fcushionValue As Single, ByVal nTriggerTime As Integer, ByVal nCurRec As Integer, ByVal nEndRec As Integer, ByVal bBreakOutSystem As Boolean, ByRef nSignalRec As Integer) As Boolean
-        '0985-#4 ONLY SIGNAL IF THE CLOSE IS ON THE CORRECT SIDE OF THE TRIGGER LINE
+        'ONLY SIGNAL IF THE CLOSE IS ON THE CORRECT SIDE OF THE TRIGGER LINE
         If (nCurRec + nTriggerTime) < nEndRec Then
             nEndRec = nCurRec + nTriggerTime
         End If
@@ -543,7 +543,7 @@ Public Class CSystemVWAPBounce
                 j = nLineIndex
             End If
 
-            '0985-#5 GUARANTEE J>=0
+            'GUARANTEE J>=0
             If j < 0 Then
                 Exit Sub
             End If

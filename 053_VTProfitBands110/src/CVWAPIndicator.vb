@@ -395,7 +395,7 @@ Public Class CVWAPIndicator
                 Dim fVWAP As Single
                 ' A period whose volume so far is zero gets 0 instead of a division by zero.
                 If Denominator > 0 Then
-                    fVWAP = CSng(Numerator / Denominator)
+                    fVWAP = Numerator / Denominator
                     ' This is also set during the uncounted first period, whose values are still
                     ' stored as 0.
                     bNoZeroVolume = True
