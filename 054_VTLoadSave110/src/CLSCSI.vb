@@ -797,7 +797,7 @@ Public Class CLSCSI
                         ' the Catch runs before nFirst is set. The symbol is then reported as not
                         ' found and the previous factor stays in place.
                         mnConvertionFactor = mtSymbols(nIndex).ConversionFactor.Trim
-                        nFirst = CType(nIndex, Integer)
+                        nFirst = nIndex
                         Exit For
                     End If
                 End If
@@ -899,10 +899,8 @@ Public Class CLSCSI
 
 
     Private Function ConstructCommoditySymbol(ByVal tSymbol As MasterRec) As String
-        Dim sRc As String
         ' Example: "SB", "03" and "05" give "SB03/05". ReadData has already trimmed each part.
-        sRc = tSymbol.sCommoditySymbol & tSymbol.DeliveryMonth & "/" & tSymbol.DeliveryYear
-        Return sRc
+        Return tSymbol.sCommoditySymbol & tSymbol.DeliveryMonth & "/" & tSymbol.DeliveryYear
     End Function
 
     Private Function GetRightDataFormat(ByVal sPath As String) As String

@@ -2274,7 +2274,7 @@ Public Class CLSMetaStock
             .x3 = 0          '1 byte (ZERO)
             ConvertVBDate2MSDate(Today, .abStartDate) '4 bytes: Start of week date.
             ConvertVBDate2MSDate(Today, .abEndDate)   '4 bytes: End of week date.
-            .sPeriod = IIf(nPeriodicity = 3, "W", "D") '1 byte: Indicates if per
+            .sPeriod = IIf(nPeriodicity = enuPeriodicity.enuPeriodWeekly, "W", "D") '1 byte: Indicates if per
             .x4 = 0          '1 byte: Always 0
             .x5 = 0          '1 byte: 23=nDaily; 39=nWeekly
             .sSymbol = sSymbol '14 bytes
@@ -2313,7 +2313,7 @@ Public Class CLSMetaStock
             .sName = sName
             .lStartDate = ConvertVBDate2MSLongEx(Today)
             .lEndDate = .lStartDate
-            .sPeriod = IIf(nPeriodicity = 3, "W", "D")
+            .sPeriod = IIf(nPeriodicity = enuPeriodicity.enuPeriodWeekly, "W", "D")
             .sSymbol = sSymbol
             .sName = sName
         End With

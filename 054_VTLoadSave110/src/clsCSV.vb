@@ -1013,7 +1013,7 @@ Imports System.Globalization
             Return False
         Else
             'Check for double quote, separator or letter
-            If header.Chars(0) <> CStr(sSeparator) AndAlso header.Chars(0) <> """" AndAlso Char.IsLetter(header.Chars(0)) = False Then
+            If header.Chars(0) <> sSeparator AndAlso header.Chars(0) <> """" AndAlso Char.IsLetter(header.Chars(0)) = False Then
                 Return False
             End If
         End If

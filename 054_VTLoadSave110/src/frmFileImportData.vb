@@ -647,10 +647,10 @@ Public Class frmFileImportData
         Me.cmbTimeZone.Items.Insert(nIdx, New ListItem(CType(-1, enuNSTimeZone), "(Use Global Setting)"))
         nIdx += 1
 
-        nTimeZone = CType(0, enuNSTimeZone)
+        nTimeZone = enuNSTimeZone.enuTZFirst
         ' Ids 0 to 74 are probed. Ids with an empty display name are skipped, so list positions
         ' drift from the enum values.
-        Do While nTimeZone <= 74
+        Do While nTimeZone <= enuNSTimeZone.enuTZLast
             sName = moTradePeriodMgr.TimeZoneMgr.GetTimeZoneDisplayName(nTimeZone)
 
             If sName.Length > 0 Then

@@ -554,29 +554,29 @@ Public Module modTypeLibUtils
     Private Function GetTypes(ByVal oAssembly As System.Reflection.Assembly) As Object()
         Dim list As ArrayList = New ArrayList
         Dim cur As Type
-        Dim module_Renamed As System.Reflection.Module = Nothing
+        Dim oModule As System.Reflection.Module = Nothing
 
         If oAssembly Is Nothing Then
             Throw New ArgumentNullException("assembly")
         End If
 
         Try
-            For Each module_Renamed In oAssembly.GetModules()
-                For Each cur In module_Renamed.GetTypes()
+            For Each oModule In oAssembly.GetModules()
+                For Each cur In oModule.GetTypes()
                     ' Only public top-level or nested-public classes and interfaces are kept;
                     ' structures, enums and non-public types are dropped.
                     If (cur.IsPublic Or cur.IsNestedPublic) And (cur.IsClass Or cur.IsInterface) Then
                         list.Add(cur)
                     End If
                 Next cur
-            Next module_Renamed
+            Next oModule
         Catch ex As Exception
-            If module_Renamed Is Nothing Then
+            If oModule Is Nothing Then
                 Log("Module GetTypes(Nothing). Exception: " & ex.Message)
                 MsgBox("Module GetTypes(Nothing). Exception: " & ex.Message)
             Else
-                Log("Module GetTypes(" & module_Renamed.Name & "). Exception: " & ex.Message)
-                MsgBox("Module GetTypes(" & module_Renamed.Name & "). Exception: " & ex.Message)
+                Log("Module GetTypes(" & oModule.Name & "). Exception: " & ex.Message)
+                MsgBox("Module GetTypes(" & oModule.Name & "). Exception: " & ex.Message)
             End If
             Throw New Exception(ex.Message)
         End Try
