@@ -256,7 +256,7 @@ Public Class CPatternHeadShoulders
             Dim atPatternData() As TypePatternData = Nothing
 
 
-            'Requirement #1: Find ALL the Patterns in this datapark
+            'Find ALL the Patterns in this datapark
             uPatternResults = FindPatterns(oDP, oIndicatorLib, uPatternResults, 0, oDP.NumRec - 1)
 
             If uPatternResults Is Nothing Then Return Nothing

@@ -540,28 +540,28 @@ Public Class CPatternTopBottom
                         afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(0), afFiltered(0)))
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
                         If tResult.sDescription = DOUBLE_BOTTOM OrElse tResult.sDescription = DOUBLE_TOP Then
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1)))
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(1), nPivotCount(1)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(1), afPivotData(1)))
                         Else
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1))) 'second occurence in the array
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1))) 'value for second pivot
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(1), nPivotCount(1))) 'second occurence in the array
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(1), afPivotData(1))) 'value for second pivot
                         End If
                         afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(1), nPivotTime(1)))
                         afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(1), afFiltered(1)))
                         oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
                         If tResult.sDescription = TRIPLE_BOTTOM OrElse tResult.sDescription = TRIPLE_TOP Then
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotCount(2), nPivotTime(2)))
-                            afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = 1, nPivotTime(1), nPivotCount(1)))
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afPivotData(2), afFiltered(2)))
-                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = 1, afFiltered(1), afPivotData(1)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(2), nPivotTime(2)))
+                            afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(1), nPivotCount(1)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(2), afFiltered(2)))
+                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(1), afPivotData(1)))
                             oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
                             ' draw a segment to the last pivot of the triple bottom
-                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = 1, nPivotTime(2), nPivotCount(2)))
-                            afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = 1, nPivotCount(2), nPivotTime(2)))
-                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = 1, afFiltered(2), afPivotData(2)))
-                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = 1, afPivotData(2), afFiltered(2)))
+                            afSeg_X_Values(0) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotTime(2), nPivotCount(2)))
+                            afSeg_X_Values(1) = CInt(IIf(tResult.nDirection = enuSignalSign.enuLong, nPivotCount(2), nPivotTime(2)))
+                            afSeg_Y_Values(0) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afFiltered(2), afPivotData(2)))
+                            afSeg_Y_Values(1) = CSng(IIf(tResult.nDirection = enuSignalSign.enuLong, afPivotData(2), afFiltered(2)))
                             oPlot.PlotPricePolyLine(afSeg_X_Values, afSeg_Y_Values, 2, manLineColor(nLineType), manLineStyle(nLineType), manLineWidth(nLineType))
 
                             ' Triple patterns leave here, so the anchor line below is drawn only
