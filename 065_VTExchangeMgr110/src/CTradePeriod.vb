@@ -1006,7 +1006,7 @@ Friend Class CTradePeriod
 		Dim nNumHolidays As Integer
 		
 		dDate = FixDate(dDate)
-		nNumHolidays = CInt(mnNumHolidays - 1)
+		nNumHolidays = mnNumHolidays - 1
 		' Both ends of a holiday range are inclusive. An empty holiday list gives False.
 		For nHoliday = 0 To nNumHolidays
 			If (dDate >= madHolidayStart(nHoliday)) And (dDate <= madHolidayEnd(nHoliday)) Then

@@ -27,7 +27,7 @@ Public Class CTradePeriodPCNT
     If moBasePC Is Nothing Then
       ' This base periodicity is rejected before a reference is requested, so a failed Initialize
       ' leaves nothing to free.
-      If nBasePeriodicity = -100 Then
+      If nBasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
         Throw New ApplicationException("Invalid base PC: " & nBasePeriodicity.ToString())
       End If
       ' The base calendar is acquired only when none is held, so Refresh and Reset re-run
