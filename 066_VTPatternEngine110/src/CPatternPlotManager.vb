@@ -798,7 +798,7 @@ Public Class CPatternPlotManager
         Dim fTBOWidth As Single
         'decide which bitmap to display depending on the zoom level of the chart.
 
-        'PERF: this is called on every draw; it was done to fix the 69631 bug,
+        'PERF: this is called on every draw; it was done to fix a bug,
         'but causes a performance cost whenever a graph with a bullet draws.
 
         If moPicture Is Nothing Then Exit Sub

@@ -30,69 +30,69 @@ Public Class CTesting
             Dim value As Single
             Dim nLineIndex As Integer
             Dim i As Integer
-            Dim InDataStore1 As CPatternBase
+            Dim oPattern As CPatternBase
 
             Try
 
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
                 '
-                goProcess.ProcessMajor = "Testing description properties for '" & InDataStore1.ShortName & "'"
+                goProcess.ProcessMajor = "Testing description properties for '" & oPattern.ShortName & "'"
                 ' With bErrorOnFailure False, the test stops at the first failed check. With True,
                 ' it keeps going so that every failed check is logged before the throw below.
-                If InDataStore1.Name Is Nothing OrElse InDataStore1.Name.Length = 0 Then
-                    Log("The pattern '" & InDataStore1.ShortName & "' does not have a name set!")
+                If oPattern.Name Is Nothing OrElse oPattern.Name.Length = 0 Then
+                    Log("The pattern '" & oPattern.ShortName & "' does not have a name set!")
                     nNumFailed += 1
                     If Not bErrorOnFailure Then Exit Sub
                 End If
-                If InDataStore1.ShortNameParam Is Nothing OrElse InDataStore1.ShortNameParam.Length = 0 Then
-                    Log("The pattern '" & InDataStore1.ShortName & "' does not have a short name set!")
+                If oPattern.ShortNameParam Is Nothing OrElse oPattern.ShortNameParam.Length = 0 Then
+                    Log("The pattern '" & oPattern.ShortName & "' does not have a short name set!")
                     nNumFailed += 1
                     If Not bErrorOnFailure Then Exit Sub
                 End If
-                If InDataStore1.Description Is Nothing OrElse InDataStore1.Description.Length = 0 Then
-                    Log("The pattern '" & InDataStore1.ShortName & "' does not have a description set!")
+                If oPattern.Description Is Nothing OrElse oPattern.Description.Length = 0 Then
+                    Log("The pattern '" & oPattern.ShortName & "' does not have a description set!")
                     nNumFailed += 1
                     If Not bErrorOnFailure Then Exit Sub
                 End If
-                goProcess.ProcessMajor = "Testing parameter properties for '" & InDataStore1.ShortName & "'"
+                goProcess.ProcessMajor = "Testing parameter properties for '" & oPattern.ShortName & "'"
                 ' Each parameter is saved, set to -33 and read back, then restored. The setter
                 ' must hand back exactly -33 as a Single.
-                For i = 0 To InDataStore1.NumParameters - 1
-                    value = InDataStore1.ParameterValue(i)
-                    InDataStore1.ParameterValue(i) = -33
-                    If InDataStore1.ParameterValue(i) <> -33 Then
-                        Log("The parameter properties in pattern '" & InDataStore1.ShortName & "' are not implemented correctly. ParamIndex=(" & i & ")")
+                For i = 0 To oPattern.NumParameters - 1
+                    value = oPattern.ParameterValue(i)
+                    oPattern.ParameterValue(i) = -33
+                    If oPattern.ParameterValue(i) <> -33 Then
+                        Log("The parameter properties in pattern '" & oPattern.ShortName & "' are not implemented correctly. ParamIndex=(" & i & ")")
                         nNumFailed += 1
                         If Not bErrorOnFailure Then Exit Sub
                     End If
-                    InDataStore1.ParameterValue(i) = value
+                    oPattern.ParameterValue(i) = value
                 Next
-                goProcess.ProcessMajor = "Testing line style properties for '" & InDataStore1.ShortName & "'"
-                For nLineIndex = 0 To InDataStore1.NumLines - 1
+                goProcess.ProcessMajor = "Testing line style properties for '" & oPattern.ShortName & "'"
+                For nLineIndex = 0 To oPattern.NumLines - 1
                     ' After this loop every line of the pattern is left at width 2, DotLine and
                     ' red.
-                    InDataStore1.LineWidth(nLineIndex) = 2
-                    InDataStore1.LineStyle(nLineIndex) = ZenveLor.enuLineStyle.enuLineStyleDot
-                    InDataStore1.LineColor(nLineIndex) = Color.Red
+                    oPattern.LineWidth(nLineIndex) = 2
+                    oPattern.LineStyle(nLineIndex) = ZenveLor.enuLineStyle.enuLineStyleDot
+                    oPattern.LineColor(nLineIndex) = Color.Red
                     ' Colors are compared through ToArgb because Color equality also compares name
                     ' and known-color state. Under plain =, Color.Red and a red built from the
                     ' same ARGB value would differ.
-                    If (InDataStore1.LineWidth(nLineIndex) <> 2) Or (InDataStore1.LineStyle(nLineIndex) <> ZenveLor.enuLineStyle.enuLineStyleDot) Or _
-                        (InDataStore1.LineColor(nLineIndex).ToArgb <> Color.Red.ToArgb) Then
-                        Log("One or more of the line properties in pattern '" & InDataStore1.ShortName & "' are not implemented correctly. LineIndex=(" & nLineIndex & ")")
+                    If (oPattern.LineWidth(nLineIndex) <> 2) Or (oPattern.LineStyle(nLineIndex) <> ZenveLor.enuLineStyle.enuLineStyleDot) Or _
+                        (oPattern.LineColor(nLineIndex).ToArgb <> Color.Red.ToArgb) Then
+                        Log("One or more of the line properties in pattern '" & oPattern.ShortName & "' are not implemented correctly. LineIndex=(" & nLineIndex & ")")
                         nNumFailed += 1
                         If Not bErrorOnFailure Then Exit Sub
                     End If
                 Next nLineIndex
                 ' nNumFailed includes failures counted before this call, so an earlier failure
                 ' also raises this throw.
-                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed testing of its properties.")
+                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & oPattern.ShortName & "' has failed testing of its properties.")
 
             Catch exc As Exception
                 ' The rethrow hands the error to the outer filter, which decides whether it is
@@ -135,7 +135,7 @@ Public Class CTesting
             Dim nTest As Integer
             Dim oDP As ZenveLor.IOTDP
             Dim oGraphManager As ZenveLor.IOTGraphManager
-            Dim InDataStore1 As CPatternBase
+            Dim oPattern As CPatternBase
             Dim oSystemPlot As ZenveLor.CSystemPlotBase
 
             Try
@@ -143,12 +143,12 @@ Public Class CTesting
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
                 '
-                If Not InDataStore1.CPRM3 Then Exit Sub
+                If Not oPattern.CPRM3 Then Exit Sub
 
                 ' Reaching here means CPRM3 was True. Patterns where it is False leave above
                 ' without a failure, though nNumTests was already raised. The loops run five sizes
@@ -185,14 +185,14 @@ Public Class CTesting
 
                         ' The message shows oDP.NumRec, the count the DP holds after
                         ' CreateDataSet, not the requested nNumRec.
-                        goProcess.ProcessMajor = "Plotting patterns for '" & InDataStore1.ShortName & "' against bad data; Test(" & nTest & ") of (" & 5 & "); Dataset(" & nStartRec & "); NumRec(" & oDP.NumRec & ")"
+                        goProcess.ProcessMajor = "Plotting patterns for '" & oPattern.ShortName & "' against bad data; Test(" & nTest & ") of (" & 5 & "); Dataset(" & nStartRec & "); NumRec(" & oDP.NumRec & ")"
 
                         oGraphManager = oTestOT.GetGraphManager
-                        oSystemPlot = oTestOT.CreatePlot(InDataStore1.ShortName, oDP, oGraphManager)
+                        oSystemPlot = oTestOT.CreatePlot(oPattern.ShortName, oDP, oGraphManager)
 
                         ' Nothing here inspects the plot. A pattern fails this test only by
                         ' letting an exception out of PlotAllPatterns.
-                        InDataStore1.PlotAllPatterns(oDP, oIndicatorLib, oSystemPlot)
+                        oPattern.PlotAllPatterns(oDP, oIndicatorLib, oSystemPlot)
 
                         oGraphManager = Nothing
                         oSystemPlot = Nothing
@@ -202,7 +202,7 @@ Public Class CTesting
 
                 ' This method counts no failures of its own after the index check, so this throw
                 ' depends on that check or on failures the caller already counted.
-                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed plotting against bad data.")
+                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & oPattern.ShortName & "' has failed plotting against bad data.")
 
                 goProcess.ProcessMajor = "Done"
 
@@ -237,7 +237,7 @@ Public Class CTesting
             Dim nNumRec As Integer
             Dim nTest As Integer
             Dim oDP As ZenveLor.IOTDP
-            Dim InDataStore1 As CPatternBase
+            Dim oPattern As CPatternBase
             Dim sCurrentTest As String = ""
             Dim nFailedBefore As Integer = nNumFailed
 
@@ -252,12 +252,12 @@ Public Class CTesting
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
                 '
-                If Not InDataStore1.CPRM3 Then Exit Sub
+                If Not oPattern.CPRM3 Then Exit Sub
 
                 ' The Select blocks have no case for 4, so test 4 keeps the nMaxNumRec of test 3:
                 ' 75 on a short run, 250 otherwise.
@@ -312,12 +312,12 @@ Public Class CTesting
                             oDP = oTestOT.GetDP
                             oTestOT.CreateDataSet(nStartRec, oDP, nNumRec, ZenveLor.enuPeriodicity.enuPeriodDaily, 1, False)
 
-                            goProcess.ProcessMajor = "Finding patterns for '" & InDataStore1.ShortName & "' against bad data; Test(" & nTest & ") of (" & 4 & "); Dataset(" & nStartRec & "); NumRec(" & nNumRec & ")"
+                            goProcess.ProcessMajor = "Finding patterns for '" & oPattern.ShortName & "' against bad data; Test(" & nTest & ") of (" & 4 & "); Dataset(" & nStartRec & "); NumRec(" & nNumRec & ")"
 
                             '
                             ' Begin testing
                             '
-                            oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, nMaxNumRec, oDP.NumRec - 1)
+                            oResults = oPattern.FindPatterns(oDP, oIndicatorLib, Nothing, nMaxNumRec, oDP.NumRec - 1)
 
                             ' ValidateResults holds the break records to the same start and end
                             ' that were passed to FindPatterns.
@@ -334,11 +334,11 @@ Public Class CTesting
                     If nNumFailed > nFailedBefore Then Exit For
                 Next nTest
 
-                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed against bad data.")
+                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & oPattern.ShortName & "' has failed against bad data.")
                 ' This runs after the throw above, so the validation message reaches the log only
                 ' when bErrorOnFailure is False or nothing failed.
                 If sCurrentTest.Length > 0 Then
-                    Log(InDataStore1.ShortName & " (TestPatternBadData): " & sCurrentTest)
+                    Log(oPattern.ShortName & " (TestPatternBadData): " & sCurrentTest)
                 End If
 
                 goProcess.ProcessMajor = "Done"
@@ -383,7 +383,7 @@ Public Class CTesting
             Dim i As Integer
             Dim nStartNumRec As Integer
             Dim oDP As ZenveLor.IOTDP
-            Dim InDataStore1 As CPatternBase
+            Dim oPattern As CPatternBase
             Dim y As Integer
 
             Try
@@ -391,12 +391,12 @@ Public Class CTesting
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
                 '
-                If Not InDataStore1.CPRM3 Then Exit Sub
+                If Not oPattern.CPRM3 Then Exit Sub
 
                 ' The dataset is built once with 500 records and then shrunk in place by one
                 ' record per pass. After the loop, oDP holds fewer records than it started with.
@@ -406,12 +406,12 @@ Public Class CTesting
                 ' i only bounds the number of passes, at most 499. NumRec falls by one each pass
                 ' along with i.
                 For i = oDP.NumRec - 1 To 1 Step -1
-                    oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
+                    oResults = oPattern.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
                     If (i = nStartNumRec - 1) And (oResults IsNot Nothing AndAlso oResults.Length > 0) Then
                         ReDim oResultsPrev(oResults.Length - 1)
                         oResults.CopyTo(oResultsPrev, 0)
                     End If
-                    goProcess.ProcessMajor = "Testing pattern '" & InDataStore1.ShortName & "' for cheating 'Anti-Cheat1'; Starting NumRec(" & nStartNumRec & "); Current NumRec(" & i & ")"
+                    goProcess.ProcessMajor = "Testing pattern '" & oPattern.ShortName & "' for cheating 'Anti-Cheat1'; Starting NumRec(" & nStartNumRec & "); Current NumRec(" & i & ")"
                     ' The loop ends as soon as either the current or the earlier result set is
                     ' empty. A pattern with no results on the full dataset is never compared.
                     If (oResults Is Nothing OrElse oResults.Length <= 0) OrElse (oResultsPrev Is Nothing OrElse oResultsPrev.Length <= 0) Then Exit For
@@ -436,7 +436,7 @@ Public Class CTesting
                         If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                             bAreEqual = (oResults(y).CompareTo(oResultsPrev(y)) = 0)
                             If Not bAreEqual Then
-                                OutputDetailedAntiCheat1Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName)
+                                OutputDetailedAntiCheat1Log(oResults, oResultsPrev, oTestOT, oDP, oPattern.ShortName)
                                 nNumFailed += 1
                                 If Not bErrorOnFailure Then Exit Sub
                             End If
@@ -454,7 +454,7 @@ Public Class CTesting
 
                 Next i
 
-                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed 'Anti-Cheat1' test.")
+                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & oPattern.ShortName & "' has failed 'Anti-Cheat1' test.")
 
                 goProcess.ProcessMajor = "Done"
 
@@ -505,19 +505,19 @@ Public Class CTesting
 
             Dim nTest As Integer
             Dim oDP As ZenveLor.IOTDP
-            Dim InDataStore1 As CPatternBase
+            Dim oPattern As CPatternBase
 
             Try
 
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
                 '
-                If Not InDataStore1.CPRM3 Then Exit Sub
+                If Not oPattern.CPRM3 Then Exit Sub
 
                 ' This runs 150 tests times 2 datasets of 500 records. Each dataset gets a full
                 ' search, then up to two re-searches per tested result.
@@ -529,7 +529,7 @@ Public Class CTesting
                         '
                         goProcess.DoEvents(False)
 
-                        goProcess.ProcessMajor = "Testing pattern '" & InDataStore1.ShortName & "' for cheating 'Anti-Cheat2'; Test(" & nTest & ") of (" & 150 & "); Dataset(" & nStartRec & "); NumRec(" & 500 & ")"
+                        goProcess.ProcessMajor = "Testing pattern '" & oPattern.ShortName & "' for cheating 'Anti-Cheat2'; Test(" & nTest & ") of (" & 150 & "); Dataset(" & nStartRec & "); NumRec(" & 500 & ")"
 
                         '
                         ' Create our data for this pattern test
@@ -540,7 +540,7 @@ Public Class CTesting
                         '
                         ' Now get the pattern results on this DP to test against
                         '
-                        oResultsPrev = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
+                        oResultsPrev = oPattern.FindPatterns(oDP, oIndicatorLib, Nothing, 0, oDP.NumRec - 1)
                         ' This Continue For moves on to the next dataset, so an empty result set
                         ' on dataset 0 does not skip dataset 1 for this test.
                         If oResultsPrev Is Nothing OrElse oResultsPrev.Length = 0 Then Continue For
@@ -591,7 +591,7 @@ Public Class CTesting
                                     '
                                     ' Re-evaluate the pattern
                                     '
-                                    oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
+                                    oResults = oPattern.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
                                     If (oResults IsNot Nothing) AndAlso (oResults.Length > i) Then
 
                                         Array.Sort(oResultsPrev, New CResultsComparer)
@@ -604,7 +604,7 @@ Public Class CTesting
                                             If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                                                 bAreEqual = (oResultsPrev(y).CompareTo(oResults(y)) = 0)
                                                 If Not bAreEqual Then
-                                                    OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
+                                                    OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, oPattern.ShortName, _
                                                         open, high, low, close, changedOpen, changedHigh, changedLow, changedClose, y, nEndRec, False)
                                                     nNumFailed += 1
                                                     If Not bErrorOnFailure Then Exit Sub
@@ -615,7 +615,7 @@ Public Class CTesting
                                         ' This branch means the re-search returned Nothing or too
                                         ' few results. The log is written with bMissing True, so
                                         ' it prints only the earlier result at index 0.
-                                        OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
+                                        OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, oPattern.ShortName, _
                                             open, high, low, close, changedOpen, changedHigh, changedLow, changedClose, 0, nEndRec, True)
                                         nNumFailed += 1
                                         If Not bErrorOnFailure Then Exit Sub
@@ -634,7 +634,7 @@ Public Class CTesting
                                     '
                                     ' Re-evaluate the pattern
                                     '
-                                    oResults = InDataStore1.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
+                                    oResults = oPattern.FindPatterns(oDP, oIndicatorLib, Nothing, 0, nEndRec)
                                     If (oResults IsNot Nothing) AndAlso (oResults.Length > i) Then
 
                                         Array.Sort(oResults, New CResultsComparer)
@@ -643,7 +643,7 @@ Public Class CTesting
                                             If oResults(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed And oResultsPrev(y).nType = ZenveLor.CPatternBase.enuPatternType.enuPatternFormed Then
                                                 bAreEqual = (oResultsPrev(y).CompareTo(oResults(y)) = 0)
                                                 If Not bAreEqual Then
-                                                    OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
+                                                    OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, oPattern.ShortName, _
                                                         open, high, low, close, changedOpen, changedHigh, changedLow, changedClose, y, nEndRec, False)
                                                     nNumFailed += 1
                                                     If Not bErrorOnFailure Then Exit Sub
@@ -651,7 +651,7 @@ Public Class CTesting
                                             End If
                                         Next y
                                     Else
-                                        OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, InDataStore1.ShortName, _
+                                        OutputDetailedAntiCheat2Log(oResults, oResultsPrev, oTestOT, oDP, oPattern.ShortName, _
                                             open, high, low, close, changedOpen, changedHigh, changedLow, changedClose, 0, nEndRec, True)
                                         nNumFailed += 1
                                         If Not bErrorOnFailure Then Exit Sub
@@ -668,7 +668,7 @@ Public Class CTesting
                     Next nStartRec
                 Next nTest
 
-                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & InDataStore1.ShortName & "' has failed 'Anti-Cheat2' test.")
+                If (bErrorOnFailure) And (nNumFailed > 0) Then Throw New ApplicationException("The pattern '" & oPattern.ShortName & "' has failed 'Anti-Cheat2' test.")
                 goProcess.ProcessMajor = "Done"
 
             Catch exc As Exception
@@ -707,7 +707,7 @@ Public Class CTesting
         Dim nEndRec As Integer
         Dim nStartBrokeRec As Integer
         Dim oGraphManager As ZenveLor.IOTGraphManager
-        Dim InDataStore1 As CPatternBase
+        Dim oPattern As CPatternBase
         Dim oSystemPlot As ZenveLor.CSystemPlotExBase
         Dim sPatternName As String
         Try
@@ -725,7 +725,7 @@ Public Class CTesting
                 '
                 ' Get the pattern object
                 '
-                InDataStore1 = gcolPatterns.GetByIndex(nPatternIndex)
+                oPattern = gcolPatterns.GetByIndex(nPatternIndex)
 
                 '
                 ' Begin testing
@@ -747,13 +747,13 @@ Public Class CTesting
                 For nTests = 1 To 20
 
                     goProcess.DoEvents(False)
-                    goProcess.ProcessMajor = "Testing pattern find speed for '" & InDataStore1.ShortName & "'; DataSet (" & nTests & ") of (" & 20 & "); NumRec(" & 1000 & ")"
+                    goProcess.ProcessMajor = "Testing pattern find speed for '" & oPattern.ShortName & "'; DataSet (" & nTests & ") of (" & 20 & "); NumRec(" & 1000 & ")"
 
                     For nDPIndex = 0 To oDPs.Length - 1
                         ' DPs with fewer than 1000 records are skipped in every pass, so all three
                         ' measures cover only the longer ones.
                         If oDPs(nDPIndex).NumRec >= 1000 Then
-                            oResults = InDataStore1.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
+                            oResults = oPattern.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
                         End If
                     Next nDPIndex
                 Next nTests
@@ -764,18 +764,18 @@ Public Class CTesting
                 ' Terminate, not plotting alone.
                 For nTests = 1 To 5
                     goProcess.DoEvents(False)
-                    goProcess.ProcessMajor = "Testing plotting speed for '" & InDataStore1.ShortName & "'; DataSet (" & nTests & ") of (" & 5 & "); NumRec(" & 1000 & ")"
+                    goProcess.ProcessMajor = "Testing plotting speed for '" & oPattern.ShortName & "'; DataSet (" & nTests & ") of (" & 5 & "); NumRec(" & 1000 & ")"
                     For nDPIndex = 0 To oDPs.Length - 1
                         If oDPs(nDPIndex).NumRec >= 1000 Then
-                            oResults = InDataStore1.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
+                            oResults = oPattern.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
                             oGraphManager = oTestOT.GetGraphManager
-                            oSystemPlot = oTestOT.CreatePlot(InDataStore1.ShortName, oDPs(nDPIndex), oGraphManager)
+                            oSystemPlot = oTestOT.CreatePlot(oPattern.ShortName, oDPs(nDPIndex), oGraphManager)
 
                             If oResults IsNot Nothing Then
                                 For i = 0 To oResults.Length - 1
                                     nStartBrokeRec = oDPs(nDPIndex).FindRecordByDate(oResults(i).dStartDate)
                                     nEndRec = oDPs(nDPIndex).FindRecordByDate(oResults(i).dEndDate)
-                                    InDataStore1.PlotSpecificPattern(
+                                    oPattern.PlotSpecificPattern(
                                         oDPs(nDPIndex),
                                         oIndicatorLib,
                                         oSystemPlot,
@@ -796,10 +796,10 @@ Public Class CTesting
 
                 For nTests = 1 To 1
                     goProcess.DoEvents(False)
-                    goProcess.ProcessMajor = "Testing blob size for '" & InDataStore1.ShortName & "'; DataSet (" & nTests & ") of (" & 1 & "); NumRec(" & 1000 & ")"
+                    goProcess.ProcessMajor = "Testing blob size for '" & oPattern.ShortName & "'; DataSet (" & nTests & ") of (" & 1 & "); NumRec(" & 1000 & ")"
                     For nDPIndex = 0 To oDPs.Length - 1
                         If oDPs(nDPIndex).NumRec >= 1000 Then
-                            oResults = InDataStore1.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
+                            oResults = oPattern.FindPatterns(oDPs(nDPIndex), oIndicatorLib, oResultsBuffer, 0, oDPs(nDPIndex).NumRec - 1)
                             If oResults IsNot Nothing Then
                                 For i = 0 To oResults.Length - 1
                                     If oResults(i).anBlobData IsNot Nothing Then
@@ -819,9 +819,9 @@ Public Class CTesting
                 If nNumBlobs > 0 Then dCurPatternSize = dTotalBlobSize / nNumBlobs
                 ' The lines are tab-separated: tag, measure, short name, 1000, then the value to
                 ' three decimals. The 1000 is fixed text, not the DP's record count.
-                Log("SPEED" & vbTab & "FIND" & vbTab & InDataStore1.ShortName & vbTab & 1000 & vbTab & Format(nSECsTotalFind, "0.000"))
-                Log("SPEED" & vbTab & "PLOT" & vbTab & InDataStore1.ShortName & vbTab & 1000 & vbTab & Format(nSECsTotalPlot, "0.000"))
-                Log("SIZE" & vbTab & "BLOBS" & vbTab & InDataStore1.ShortName & vbTab & 1000 & vbTab & Format(dCurPatternSize, "0.000"))
+                Log("SPEED" & vbTab & "FIND" & vbTab & oPattern.ShortName & vbTab & 1000 & vbTab & Format(nSECsTotalFind, "0.000"))
+                Log("SPEED" & vbTab & "PLOT" & vbTab & oPattern.ShortName & vbTab & 1000 & vbTab & Format(nSECsTotalPlot, "0.000"))
+                Log("SIZE" & vbTab & "BLOBS" & vbTab & oPattern.ShortName & vbTab & 1000 & vbTab & Format(dCurPatternSize, "0.000"))
 
             Catch exc As Exception
                 Throw exc

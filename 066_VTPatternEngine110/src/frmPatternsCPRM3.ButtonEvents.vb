@@ -192,15 +192,15 @@ Partial Friend Class frmPatternsCPRM3
                                         ' so a Min # of 1 drops it.
                                         If Not (chkFilterAll.Checked = False And mtResults(lTmp).mtStats.mnNumPatterns = 0) Then
                                             'filters:
-                                            If CStr(txtMinNum.Text).Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mnNumPatterns < CInt(CStr(txtMinNum.Text)))
+                                            If txtMinNum.Text.Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mnNumPatterns < CInt(txtMinNum.Text))
                                             ' The filters run in order and stop at the first
                                             ' failure, and a blank box turns its filter off. Max
                                             ' ADD is the only upper bound: a row fails when its
                                             ' drawdown is above the limit.
-                                            If bFilteredOut = False AndAlso CStr(txtMinPPT.Text).Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfPPT < CSng(CStr(txtMinPPT.Text)))
-                                            If bFilteredOut = False AndAlso CStr(txtMinHR.Text).Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfHR < CSng(CStr(txtMinHR.Text)))
-                                            If bFilteredOut = False AndAlso CStr(txtMinAPR.Text).Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfAPR < CSng(CStr(txtMinAPR.Text)))
-                                            If bFilteredOut = False AndAlso CStr(txtMaxADD.Text).Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfWDD > CSng(CStr(txtMaxADD.Text)))
+                                            If bFilteredOut = False AndAlso txtMinPPT.Text.Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfPPT < CSng(txtMinPPT.Text))
+                                            If bFilteredOut = False AndAlso txtMinHR.Text.Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfHR < CSng(txtMinHR.Text))
+                                            If bFilteredOut = False AndAlso txtMinAPR.Text.Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfAPR < CSng(txtMinAPR.Text))
+                                            If bFilteredOut = False AndAlso txtMaxADD.Text.Length > 0 Then bFilteredOut = (mtResults(lTmp).mtStats.mfWDD > CSng(txtMaxADD.Text))
                                         End If
                                         If FL.Pattern.UsesTerm AndAlso FL.colSubPatterns.Item(PatternInfo.PatternCode).Enabled AndAlso Not bFilteredOut Then
                                             'pattern is filtered out but we want to know the total over all terms... also, we want to update the underlying pattern enums:

@@ -213,7 +213,7 @@ Friend Class frmPatternsNoPRCM
             Case chkPivotsLT.Checked
                 nPivotTerm = ZenveLor.enuTerm.enuTermLong
             Case Else
-                nPivotTerm = -1
+                nPivotTerm = ZenveLor.enuTerm.enuTermNone
         End Select
 
         'Right edge

@@ -317,7 +317,7 @@ Friend Class frmResults
 
                                     ' Terms marked -1 or with no patterns found get no row, and
                                     ' GetValues then falls back on the saved term for them.
-                                    If .mnTerm = -1 Then
+                                    If .mnTerm = ZenveLor.enuTerm.enuTermNone Then
                                         GoTo SkipThisTerm
                                     End If
                                     'does it have pattern results
