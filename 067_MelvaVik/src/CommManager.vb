@@ -343,7 +343,7 @@ Imports ZenveLor
 
                                     'note: will try reconnect every ReconnectInterval seconds, but this is throttled 
                                     '       so it won't try more then once every n seconds, and this
-                                    '       will avoid the problem in defect 173 on bugzilla, regardless of the
+                                    '       will avoid reconnecting too often, regardless of the
                                     '       length of the ReconnectInterval
                                     If (DateDiff(DateInterval.Second, .RequestConnectTime, Now) > .DelayConnect) Then '15 secs default
                                         .BeginConnect()
