@@ -659,11 +659,8 @@ Friend Class CResult
                              ByVal nCompression As Short, _
                              ByVal dDate As Date) As String
 
-        Dim sKey As String
-        sKey = msKey & ";" & sItem & ";" & CInt(nPeriodicity).ToString & ";" & nCompression.ToString & ";" & DateFormatToUS(dDate)
-
         'done
-        Return sKey
+        Return msKey & ";" & sItem & ";" & CInt(nPeriodicity).ToString & ";" & nCompression.ToString & ";" & DateFormatToUS(dDate)
 
     End Function
 
