@@ -34,16 +34,16 @@ Public Class CDBStop
                 ' Unit codes are 3 points, 2 percent, 1 ATR and 4 pips. Any other code falls
                 ' through and returns Nothing.
                 Select Case mnUnit
-                    Case 3
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Return "Darvas Box Classic Stop with " & mafParamValue(0) & " points cushion."
 
-                    Case 2
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Return "Darvas Box Classic Stop with " & mafParamValue(0) & "% cushion."
 
-                    Case 1
+                    Case enuPriceUnit.enuPriceUnitATR
                         Return "Darvas Box Classic Stop with " & mafParamValue(0) & " ATR cushion."
 
-                    Case 4
+                    Case enuPriceUnit.enuPriceUnitPip
                         Return "Darvas Box Classic Stop with " & mafParamValue(0) & " PIP cushion."
 
                 End Select
@@ -61,7 +61,7 @@ Public Class CDBStop
             ' Record 0 is rejected because the bar before entry is read.
             If lEntryRec <= 0 Then Return
             ' Unit 1 (ATR) needs a positive ATR length in parameter 1.
-            If mafParamValue(1) <= 0 AndAlso CType(mnUnit, enuPriceUnit) = 1 Then Return
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Return
             ' GoThru keeps the passed entry value. The other options take the entry open, the
             ' prior close, or the prior low for longs and the prior high for shorts.
             Select Case mnEntryCalcOption
@@ -134,7 +134,7 @@ Public Class CDBStop
         Dim s As String = String.Empty
         Try
             If oDP.NumRec <= 0 Then Return
-            If mafParamValue(1) <= 0 AndAlso CType(mnUnit, enuPriceUnit) = 1 Then Return
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Return
             Dim lSigRec As Integer
             Dim lExitRec As Integer
             Dim lNextRec As Integer
@@ -183,7 +183,7 @@ Public Class CDBStop
         Dim s As String = String.Empty
         Try
             If lEntryRec <= 0 Then Exit Sub
-            If mafParamValue(1) <= 0 AndAlso CType(mnUnit, enuPriceUnit) = 1 Then Exit Sub
+            If mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then Exit Sub
             ' The Nothing check runs before Length is read. The cache is also rebuilt when it
             ' does not reach lEntryRec.
             If StrComp(msSymbol, oDP.Symbol, vbTextCompare) <> 0 Or mafTops Is Nothing OrElse mafTops.Length - 1 < lEntryRec Then
