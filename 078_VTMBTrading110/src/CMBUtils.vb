@@ -281,13 +281,13 @@ Friend Class CMBUtils
 
     ''' <summary>
     ''' Classification by account: any symbol on a forex-permitted account is forex, even an empty
-    ''' one. Otherwise, Nothing or empty returns -1 cast to the enum. "/" is tested before "+", so a
+    ''' one. Otherwise, Nothing or empty returns enuSymbolTypeInvalid (-1). "/" is tested before "+", so a
     ''' "+" symbol containing "/" is a futures option.
     ''' </summary>
     Friend Shared Function GetSymbolType(ByVal oMBTAccount As MBTORDERSLib.MbtAccount, ByVal sMBSymbol As String) As ZenveLor.enuSymbolType
         If oMBTAccount.PermedForForex Then Return ZenveLor.enuSymbolType.enuSymbolTypeForex
         If sMBSymbol Is Nothing OrElse sMBSymbol.Length = 0 Then
-            Return CType(-1, ZenveLor.enuSymbolType)
+            Return ZenveLor.enuSymbolType.enuSymbolTypeInvalid
         ElseIf InStr(sMBSymbol, "/", CompareMethod.Text) > 0 Then
             Return ZenveLor.enuSymbolType.enuSymbolTypeFutureOption
         ElseIf sMBSymbol.StartsWith("+") Then
@@ -306,7 +306,7 @@ Friend Class CMBUtils
         If sExchange IsNot Nothing AndAlso InStr(sExchange, "Forex", CompareMethod.Text) > 0 Then
             Return ZenveLor.enuSymbolType.enuSymbolTypeForex
         ElseIf sMBSymbol Is Nothing OrElse sMBSymbol.Length = 0 Then
-            Return CType(-1, ZenveLor.enuSymbolType)
+            Return ZenveLor.enuSymbolType.enuSymbolTypeInvalid
         ElseIf InStr(sMBSymbol, "/", CompareMethod.Text) > 0 Then
             Return ZenveLor.enuSymbolType.enuSymbolTypeFutureOption
         Else
@@ -542,39 +542,39 @@ Friend Class CMBUtils
     ''' </summary>
     Friend Shared Function GetNSOrderEvent(ByVal sEvent As String) As ZenveLor.IOrder.enuOrderEvent
         Select Case True
-            Case CBool(StrComp(sEvent, ORDER_EVENT_ACK, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_ACK, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
-            Case CBool(StrComp(sEvent, ORDER_EVENT_ACCEPTED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_ACCEPTED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
-            Case CBool(StrComp(sEvent, ORDER_EVENT_SESSION_OPEN, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_SESSION_OPEN, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
-            Case CBool(StrComp(sEvent, ORDER_EVENT_SUSPENDED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_SUSPENDED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderAcknowleged
-            Case CBool(StrComp(sEvent, ORDER_EVENT_CANCELLED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_CANCELLED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
-            Case CBool(StrComp(sEvent, ORDER_EVENT_ORDER_CANCELLED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_ORDER_CANCELLED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
-            Case CBool(StrComp(sEvent, ORDER_EVENT_CANCEL, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_CANCEL, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderCanceled
-            Case CBool(StrComp(sEvent, ORDER_EVENT_EXECUTED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_EXECUTED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderExecuted
-            Case CBool(StrComp(sEvent, ORDER_EVENT_LIVE, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_LIVE, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderLive
-            Case CBool(StrComp(sEvent, ORDER_EVENT_REJECTED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_REJECTED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderRejected
-            Case CBool(StrComp(sEvent, ORDER_EVENT_CANCEL_REJECTED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_CANCEL_REJECTED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderCancelRejected
-            Case CBool(StrComp(sEvent, ORDER_EVENT_ENTER, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_ENTER, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderEnter
-            Case CBool(StrComp(sEvent, ORDER_EVENT_SESSION_CLOSED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_SESSION_CLOSED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderRejected
-            Case CBool(StrComp(sEvent, ORDER_EVENT_PRICE_UPDATE, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_PRICE_UPDATE, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderPriceUpdate
-            Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACE, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_REPLACE, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplacePlaced
-            Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACED, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_REPLACED, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplacePlaced
-            Case CBool(StrComp(sEvent, ORDER_EVENT_REPLACE_REJECT, CompareMethod.Text) = 0)
+            Case StrComp(sEvent, ORDER_EVENT_REPLACE_REJECT, CompareMethod.Text) = 0
                 Return ZenveLor.IOrder.enuOrderEvent.enuOrderReplaceRejected
         End Select
     End Function

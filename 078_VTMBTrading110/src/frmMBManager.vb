@@ -65,7 +65,7 @@ Partial Friend Class frmMBManager
 
                 oIni = New VelnoMex.CIni(BrokerageDBPath(), INITableName())
                 oIni.RestoreFormPosition(Me, Me.Location, Me.Size)
-                chkAlwaysTop.Checked = oIni.LoadData(INI_SECTION_MB_MANAGER, INI_ITEM_ALWAYS_ON_TOP, CBool(False))
+                chkAlwaysTop.Checked = oIni.LoadData(INI_SECTION_MB_MANAGER, INI_ITEM_ALWAYS_ON_TOP, False)
                 oIni.Dispose()
                 oIni = Nothing
 
