@@ -64,7 +64,7 @@ Public Class CSystemRSITLB
 		Dim arrFlat As Single()
 		Try
 		'Use variables defined at system level to run system
-		Dim fRSIPeriod As Integer
+		Dim nRSIPeriod As Integer
 		Dim fShortLevel As Single
 		Dim fLongLevel As Single
 		Dim bFilteredOnly As Boolean = False
@@ -76,7 +76,7 @@ Public Class CSystemRSITLB
 
 
 		'get parameters
-		fRSIPeriod = moInd.ParameterValue(0)
+		nRSIPeriod = moInd.ParameterValue(0)
 		' System parameter 0 (offset by mnSystemParms) is the short level and parameter 1 is the
 		' long level.
 		fShortLevel = ParameterValue(mnSystemParms + 0)
@@ -85,7 +85,7 @@ Public Class CSystemRSITLB
 		 ' RSI is computed over the whole series from record 0, not just nStartRec to nEndRec, so
 		 ' bars near the start of the range keep their lookback. If it returns False, no signals
 		 ' are recorded.
-		 If oIndicators.indRelStrengthIndex(0, oDP.NumRec, oDP.ArrClose, fRSIPeriod, arrFlat) = True Then
+		 If oIndicators.indRelStrengthIndex(0, oDP.NumRec, oDP.ArrClose, nRSIPeriod, arrFlat) = True Then
 
 			'Set the current result to signal on the current array
 			tCurResult = RunSignals(nStartRec, nEndRec, oDP, _
@@ -118,7 +118,7 @@ Public Class CSystemRSITLB
 		Dim bShowSystemLines As Boolean = False
 		Dim bReverseOnLR As Boolean = True
 		'Use variables defined at system level to run system
-		Dim fRSIPeriod As Integer
+		Dim nRSIPeriod As Integer
 		Dim fShortLevel As Single
 		Dim fLongLevel As Single
 		Dim tCurResult As CPatternBase.TypePatternResult()
@@ -129,7 +129,7 @@ Public Class CSystemRSITLB
 		WriteLinesBack(Me, moInd, moTrendlines)
 
 		'Get parameters
-		fRSIPeriod = moInd.ParameterValue(0)
+		nRSIPeriod = moInd.ParameterValue(0)
 		fShortLevel = ParameterValue(mnSystemParms + 0)
 		fLongLevel = ParameterValue(mnSystemParms + 1)
 
@@ -143,7 +143,7 @@ Public Class CSystemRSITLB
 			Exit Sub
 		End If
 
-		 If oIndicators.indRelStrengthIndex(0, oDP.NumRec, oDP.ArrClose, fRSIPeriod, arrFlat) = True Then
+		 If oIndicators.indRelStrengthIndex(0, oDP.NumRec, oDP.ArrClose, nRSIPeriod, arrFlat) = True Then
 			'Set the current result to signal on the current array
 			tCurResult = RunSignals(0, oDP.NumRec - 1, oDP, _
 					oSignals, oIndicators, oPlot, True, moTrendlines, moInd, arrFlat)
