@@ -102,8 +102,8 @@ Public Class CVolumeAtPrice
                                            bSeperateArrays, mafParamValue, _
                                            manLineColor, manLineStyle, manLineWidth, False)
 
-            ' SIZE is converted to Single before it goes to the profile.
-            nSize = CType(Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.SIZE), Single)
+            ' SIZE goes to the profile as the Single that ParameterValue returns.
+            nSize = Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.SIZE)
             ' OUTPUTUNIT is held as a number and cast to an enuMoneyZoneUnit value.
             Dim enuOutputUnit As enuMoneyZoneUnit = CType(Me.ParameterValue(enuVOLUMEATPRICE_PARAMETERS.OUTPUTUNIT), enuMoneyZoneUnit)
 
