@@ -52,7 +52,7 @@ Public Class CDevelopingMoneyZone
         Try
             nLastRec = oDP.NumRec - 1
 
-            fSize = CSng(ParameterValue(0))
+            fSize = ParameterValue(0)
             anUnit = CType(ParameterValue(1), ZenveLor.enuMoneyZoneUnit)
 
             ReDim afScale(nLastRec)

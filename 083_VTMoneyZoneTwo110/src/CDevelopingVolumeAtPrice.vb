@@ -48,7 +48,7 @@ Public Class CDevelopingVolumeAtPrice
         Try
             nLastRec = oDP.NumRec - 1
 
-            fSize = CSng(ParameterValue(0))
+            fSize = ParameterValue(0)
             anUnit = CType(ParameterValue(1), ZenveLor.enuMoneyZoneUnit)
 
             ReDim afScale(nLastRec)
@@ -135,7 +135,7 @@ Public Class CDevelopingVolumeAtPrice
             ReDim afDummy(oDP.NumRec - 1)
 
             ' Determine input parameter values used to calculate the developing volume at price
-            fSize = CSng(ParameterValue(0))
+            fSize = ParameterValue(0)
             anUnit = CType(ParameterValue(1), ZenveLor.enuMoneyZoneUnit)
             If oDP.Periodicity <= ZenveLor.enuPeriodicity.enuPeriodMinutes Then
                 nLength = CInt(ParameterValue(3))

@@ -117,7 +117,7 @@ Public Module modCommon
                 If BoundaryCrossed(adDate, nLoop, oDP.Periodicity, nBoundary, -nEndRecs) Then Exit For
             Next
         Else
-            nLookbackFeeble = 0
+            nLookbackFeeble = enuMoneyZoneHistorical.enuHistorical
         End If
 
         For nEndRec = nEndRecs To 1 Step -1
@@ -678,13 +678,13 @@ Public Module modCommon
         Dim anLineStyleIndex() As Short
         Dim anHorzLineStyleIndex() As Short
         Dim fValue As Single
-        Dim afTPOIncrement As Single
+        Dim fTPOIncrement As Single
         Dim fHighValue As Single
         Dim fLowValue As Single
         Dim nBoundary As enuMoneyZoneBoundaries
 
         Dim nEndRecs As Integer = oDP.NumRec - 1
-        afTPOIncrement = afParams(0)
+        fTPOIncrement = afParams(0)
         Dim nEndRec As Integer
         Dim nStartRec As Integer
         Dim nLineCount As Integer
@@ -755,7 +755,7 @@ Public Module modCommon
                         nLineCount = nCurRec - 1
                     End If
 
-                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, afTPOIncrement, nUnit, afMoneyZoneLevels) Then
+                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, fTPOIncrement, nUnit, afMoneyZoneLevels) Then
                         If oIndicators.indMoneyZoneData(oDP, nMaxStartRec, nMaxEndRec, afMoneyZoneLevels, afLowTPO, fLowValue, fValue, fHighValue, nLength, nIndex, nMaxVolume) Then
                             afLongIndicator(nCurRec) = fHighValue
                             afShortIndicator(nCurRec) = fLowValue
@@ -808,7 +808,7 @@ Public Module modCommon
         Dim anLineStyleIndex() As Short
         Dim fmaxvolume As Single
         Dim nPOCVol As Single
-        Dim afTPOIncrement As Single = afParam(0)
+        Dim fTPOIncrement As Single = afParam(0)
         Dim nEndRecs As Integer = oDP.NumRec - 1
         Dim nNumRecs As Integer
         Dim nStart As Integer
@@ -849,7 +849,7 @@ Public Module modCommon
                         nNumRecs = nCurRec - 1
                     End If
 
-                    If oIndicators.indMoneyZoneScale(oDP, nEnd, nStart, afTPOIncrement, nUnit, afMoneyZoneLevels) Then
+                    If oIndicators.indMoneyZoneScale(oDP, nEnd, nStart, fTPOIncrement, nUnit, afMoneyZoneLevels) Then
                         If oIndicators.indMoneyZoneVolumeData(oDP, nEnd, nStart, afMoneyZoneLevels, afLowTPO, nPOCVol, nLength, fmaxvolume) Then
                             ' Long and short outputs are equal, so bSeperateArrays is False.
                             afLongIndicator(nCurRec) = nPOCVol
@@ -895,7 +895,7 @@ Public Module modCommon
         Dim anPtCount() As Integer
         Dim anLineStyleIndex() As Short
         Dim nVal As Single
-        Dim afTPOIncrement As Single = afParam(0)
+        Dim fTPOIncrement As Single = afParam(0)
         Dim fHighValue As Single
         Dim fLowValue As Single
         Dim nEndRecs As Integer = oDP.NumRec - 1
@@ -942,7 +942,7 @@ Public Module modCommon
                         nNumRecs = nCurRec - 1
                     End If
 
-                    If oIndicators.indMoneyZoneScale(oDP, nStart, nEnd, afTPOIncrement, nUnit, afMoneyZoneLevels) Then
+                    If oIndicators.indMoneyZoneScale(oDP, nStart, nEnd, fTPOIncrement, nUnit, afMoneyZoneLevels) Then
                         If oIndicators.indMoneyZoneData(oDP, nStart, nEnd, afMoneyZoneLevels, afLowTPO, fLowValue, nVal, fHighValue, nLength, nIndex, nMaxVolume) Then
                             afLongIndicator(nCurRec) = nVal
                             afShortIndicator(nCurRec) = nVal
@@ -991,7 +991,7 @@ Public Module modCommon
         Dim anLineStyleIndex() As Short
         Dim fmaxvolume As Single
         Dim nVal As Single
-        Dim afTPOIncrement As Single = afParam(0)
+        Dim fTPOIncrement As Single = afParam(0)
         Dim fUpperValue As Single
         Dim fLowerValue As Single
         Dim nEndRec As Integer = oDP.NumRec - 1
@@ -1064,7 +1064,7 @@ Public Module modCommon
                         Next
                         nStart = nCurRec - 1
                     End If
-                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, afTPOIncrement, nUnit, afMoneyZoneLevels) Then
+                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, fTPOIncrement, nUnit, afMoneyZoneLevels) Then
                         oIndicators.indMoneyZoneVolumeData(oDP, nMaxStartRec, nMaxEndRec, afMoneyZoneLevels, afLowTPO, nVal, nLength, fmaxvolume)
                     End If
                 End If
@@ -1150,7 +1150,7 @@ Public Module modCommon
         Dim fCushionFactor As Single
         Dim fLowerValue As Single
         Dim nVal As Single
-        Dim afTPOIncrement As Single = afParam(0)
+        Dim fTPOIncrement As Single = afParam(0)
         Dim fUpperValue As Single
         Dim fHighValue As Single
         Dim fLowValue As Single
@@ -1222,7 +1222,7 @@ Public Module modCommon
                         Next
                         nStart = nCurRec - 1
                     End If
-                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, afTPOIncrement, nUnit, afMoneyZoneLevels) Then
+                    If oIndicators.indMoneyZoneScale(oDP, nMaxStartRec, nMaxEndRec, fTPOIncrement, nUnit, afMoneyZoneLevels) Then
                         oIndicators.indMoneyZoneData(oDP, nMaxStartRec, nMaxEndRec, afMoneyZoneLevels, afLowTPO, fLowValue, nVal, fHighValue, nLength, nIndex, nMaxVolume)
                     End If
                 End If
