@@ -1470,7 +1470,7 @@ Friend Class CARM2KB
 		Dim fAngle, fChannel As Double
 		Dim anPivot As Integer
 		Dim nPPoint1, nPPoint2 As Integer
-		Dim anPivotType As Integer
+		Dim nPivotType As Integer
 		fChannel = 0.0
 		fAngle = 0.0
 
@@ -1487,7 +1487,7 @@ Friend Class CARM2KB
 		anPivot = oPivotPoint.anPoint(CShort(enuTerm), nPPoint - 2)
 		nPPoint1 = oPivotPoint.anPoint(CShort(enuTerm), nPPoint - 1)
 		nPPoint2 = oPivotPoint.anPoint(CShort(enuTerm), nPPoint)
-		anPivotType = oPivotPoint.anType(CShort(enuTerm), nPPoint - 2)
+		nPivotType = oPivotPoint.anType(CShort(enuTerm), nPPoint - 2)
 
 		If (anPivot = nPPoint2) Or (afClose(anPivot) = 0) Then
 			sKeyString(ndxKey) = "Z"c
@@ -1497,7 +1497,7 @@ Friend Class CARM2KB
 
 
 		' Slot 0 has type 999, so a factor using slot 0 as its newer pivot takes the peak branch.
-		If (anPivotType = enuPivotType.enuPivotTypeValley) Then
+		If (nPivotType = enuPivotType.enuPivotTypeValley) Then
 
 			fAngle = (afLow(anPivot) - afLow(nPPoint2)) / (anPivot - nPPoint2)
 			fChannel = (afHigh(nPPoint1) - (afLow(nPPoint2) + fAngle * _
@@ -1576,7 +1576,7 @@ Friend Class CARM2KB
 			ByVal nPPoint As Integer)
 
 		Dim nPPoint1, nPPoint2, nPPoint3 As Integer
-		Dim bPivotType As Integer
+		Dim nPivotType As Integer
 		Dim frRatio As Double
 		frRatio = 0
 
@@ -1592,9 +1592,9 @@ Friend Class CARM2KB
 		nPPoint1 = oPivotPoint.anPoint(CShort(enuTerm), nPPoint - 2)
 		nPPoint2 = oPivotPoint.anPoint(CShort(enuTerm), nPPoint - 1)
 		nPPoint3 = oPivotPoint.anPoint(CShort(enuTerm), nPPoint)
-		bPivotType = oPivotPoint.anType(CShort(enuTerm), nPPoint - 1)
+		nPivotType = oPivotPoint.anType(CShort(enuTerm), nPPoint - 1)
 
-		If (bPivotType = enuPivotType.enuPivotTypeValley) Then
+		If (nPivotType = enuPivotType.enuPivotTypeValley) Then
 			If (afHigh(nPPoint3) <> afLow(nPPoint2)) Then
 				frRatio = 100 * (CDbl(afClose(nPPoint1)) - afLow(nPPoint2)) / (afHigh(nPPoint3) - afLow(nPPoint2))
 			Else

@@ -817,7 +817,7 @@ Imports System.Windows.Forms
          nSigSign = modSignals.SigSign(CInt(anSig.GetValue(nRec)))
          nLabel = 9
 
-         If nSigSign = 0 Then Continue For
+         If nSigSign = VelnoMex.modSignals.enuSigSign.enuNone Then Continue For
 
          nLabel = 10
 

@@ -819,7 +819,6 @@ Imports VelnoMex
   Private Function ConvertDPRecordToConfirmRecord(ByVal nRec As Integer, ByVal oDP As COTDPBase, ByVal oDPConfirm As COTDPBase, ByVal bUsePreviousFullBar As Boolean) As Integer
 
     Dim dt As DateTime
-    Dim nConfirmRec As Integer
 
     dt = oDP.Date(nRec)
 
@@ -828,9 +827,7 @@ Imports VelnoMex
       dt = oDPConfirm.TradePeriodPC.PrevTradeDate(dt)
     End If
 
-    nConfirmRec = oDP.FindRecordByDate(dt)
-
-    Return nConfirmRec
+    Return oDP.FindRecordByDate(dt)
 
   End Function
   Private Function ConfirmSignal(ByVal nSig As Integer, ByVal nTotalConfirm As Integer, ByVal nNumLongs As Integer, ByVal nNumShorts As Integer, ByVal nMethod As enuConfirmationMethod, ByVal fPercent As Single) As Boolean

@@ -3259,19 +3259,19 @@ ErrTrap:
     End Sub
 
     Private Sub Update06ParameterTable(ByVal atParams() As FilterParameters, ByVal bNeedFixName As Boolean)
-        Dim anIndex As Integer
+        Dim nIndex As Integer
         Dim drow As DataRow
         Dim dr() As DataRow = mdtParameters.Select("Name ='" & modDBUtils.SQLFixup(atParams(0).sFilterName) & "'")
 
         'remove the rows with same filter (rows in parameter table) instead of same block id key (rows in filter table)
-        For anIndex = 0 To dr.Length - 1
-            dr(anIndex).Delete()
+        For nIndex = 0 To dr.Length - 1
+            dr(nIndex).Delete()
         Next
-        For anIndex = 0 To atParams.Length - 1
+        For nIndex = 0 To atParams.Length - 1
             drow = mdtParameters.NewRow
-            Init06ParameterRowFromStruct(drow, atParams(anIndex), bNeedFixName)
+            Init06ParameterRowFromStruct(drow, atParams(nIndex), bNeedFixName)
             mdtParameters.Rows.Add(drow)
-        Next anIndex
+        Next nIndex
     End Sub
 
     Private Sub Init06ParameterRowFromStruct(ByRef oRow As DataRow, ByVal atParam As FilterParameters, ByVal bNeedFixName As Boolean)

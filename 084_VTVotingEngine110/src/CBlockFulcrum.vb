@@ -917,7 +917,7 @@ Partial Public Class CBlockFulcrum
             ' nNewOrderAction keeps its last value across fulcrums. When it is zero, the scan
             ' resumes after the last bar the inner loop reached. For example, if the inner loop
             ' ran to 14, lJndex is 15, lIndex becomes 14, and the outer Next moves on to bar 15.
-            If nNewOrderAction = 0 Then lIndex = lJndex - 1
+            If nNewOrderAction = ZenveLor.IOrder.enuOrderAction.enuNoAction Then lIndex = lJndex - 1
           End If 'check if an order for this direction already exists
         End If
       Next

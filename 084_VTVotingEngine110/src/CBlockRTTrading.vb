@@ -745,8 +745,8 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
       Dim logicSignal As Single
       Dim bPivot As Boolean
 
-      Dim lStartDate As Date
-      Dim lEndDate As Date
+      Dim dStartDate As Date
+      Dim dEndDate As Date
       Dim lRec As Integer
       Dim lStartTime As TimeSpan
       Dim lEndTime As TimeSpan
@@ -792,9 +792,9 @@ Partial Public Class CBlockRTTrading : Inherits CStrategyBlockBase
           ' A bar passes when it is at least StartHour:StartMinute after the value MakeTradeDate
           ' returns, and at most EndHour:EndMinute before the value MakeCloseDate returns.
           ' Example: the defaults of 1:00 and 1:00 close the first and last hour.
-          lStartDate = oTradePeriod.MakeTradeDate(adDate(lRec)).Add(lStartTime)
-          lEndDate = oTradePeriod.MakeCloseDate(adDate(lRec)).Subtract(lEndTime)
-          If adDate(lRec) < lStartDate OrElse adDate(lRec) > lEndDate Then
+          dStartDate = oTradePeriod.MakeTradeDate(adDate(lRec)).Add(lStartTime)
+          dEndDate = oTradePeriod.MakeCloseDate(adDate(lRec)).Subtract(lEndTime)
+          If adDate(lRec) < dStartDate OrElse adDate(lRec) > dEndDate Then
             abInitLongFilter(lRec) = False
             abLongFilter(lRec) = False
             abInitShortFilter(lRec) = False

@@ -199,7 +199,7 @@ Partial Public Class CBlockStops
                 nProgress = CInt(((nStopProg + 1) / mcolStops.Count) * 100)
                 ' Reports on multiples of 5 or once progress passes the last report plus 5.
                 If nProgress Mod 5 = 0 Or nProgress > nNextProgress Then
-                    If nPass <> 0 Then
+                    If nPass <> enuNeuralNetworkPass.enuAnalyze Then
                         goProcess.ProcessMajor = String.Format("{0}: Collecting Samples...", oDP.Symbol)
                     Else
                         goProcess.ProcessMajor = String.Format("{0}: {1}: Optimizing {2} {3} ({4})%...", oDP.Symbol, msStrategyDisplayName, msUniqueID, sTimeFrame, nProgress)
@@ -325,7 +325,7 @@ Partial Public Class CBlockStops
             ' bOptimize is already True.
             If (bOptimize Or (CStrategyBlockUtils.LoadResult(oResult, oDP.Periodicity, oDP.Compression, tSettings.dBTEndDate, "Entry", mtEntryExecution.msName, tSettings, mtEntryExecution.afOptParam) = False)) Then
                 If nLenBT > 0 Then
-                    If nPass <> 0 Then
+                    If nPass <> enuNeuralNetworkPass.enuAnalyze Then
                         goProcess.ProcessMajor = String.Format("{0}: Collecting Samples...", oDP.Symbol)
                     Else
                         goProcess.ProcessMajor = String.Format("{0}: {1}: Optimizing entry execution {2} {3}...", oDP.Symbol, msStrategyDisplayName, msUniqueID, sTimeFrame)

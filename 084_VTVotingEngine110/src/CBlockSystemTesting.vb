@@ -82,7 +82,7 @@ Imports ZenveLor.modMain
         'Load lists and member variables
         ApplySettings(oIni)
 
-        'FIX: VT-2918: If we have loaded the block then we need to mark as dirty 
+        'If we have loaded the block then we need to mark as dirty 
         '              so that we re-save the block settings when we save the profile.
         mbDirty = True
         mdSettingsDate = Now
@@ -885,7 +885,7 @@ Imports ZenveLor.modMain
             If tSysInfo.oSystem.NumParameters > 0 And tSysInfo.bOptimize Then
 
                 'load the parameters -> automatically write these parameters into the system that we're calling
-                Call goProfile.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
+                Call goProfile.GetAnalyzeSettings(Nothing, enuPeriodicity.enuPeriodInvalid, 0, tSettings)
 
                 If Not CStrategyBlockUtils.LoadResult(oResult, nPeriodicity, nCompression, tSettings.dBTEndDate, "Systems", tSysInfo.sName, tSettings, anParam) Then
                     anParam = tSysInfo.afDefParam
@@ -1155,7 +1155,7 @@ Imports ZenveLor.modMain
 
             ' For a method value of 3 the answer depends only on the timeframe offset: nothing
             ' needs optimizing when mnTimeframe is zero or negative.
-            If mnHigherTimeframesMethod = CType(3, enuHigherTimeframesMethod) Then Return mnTimeframe <= 0
+            If mnHigherTimeframesMethod = enuHigherTimeframesMethod.enuUseCurrentBar Then Return mnTimeframe <= 0
 
             Return True
 
@@ -1471,7 +1471,7 @@ Imports ZenveLor.modMain
                                     ByVal oDP As CNSDPBase, ByVal oSymbol As INSSymbol, _
                                     ByVal nStartRec As Integer, ByVal nNumRec As Integer) As Boolean
 
-        Dim oOptimize As Boolean, oOptimizeDP As COTDPBase, anSig() As Integer
+        Dim bOptimize As Boolean, oOptimizeDP As COTDPBase, anSig() As Integer
         Dim oArgsList As SortedList, nTotRec As Integer
         Dim lStartRec As Integer, lNumRec As Integer
 
@@ -1486,7 +1486,7 @@ Imports ZenveLor.modMain
         lNumRec = nNumRec + (nStartRec - lStartRec)
         If lStartRec + lNumRec > oDP.NumRec Then lNumRec = oDP.NumRec - lStartRec
 
-        oOptimize = False
+        bOptimize = False
         nTotRec = lStartRec + lNumRec
         ' The optimizer runs on the object returned by Copy(nTotRec), where nTotRec is the end of
         ' the window, not on oDP itself.
@@ -1501,14 +1501,14 @@ Imports ZenveLor.modMain
         ' NumParameters in InitSystems.
         tSystemInfo.afDefParam.CopyTo(tSystemInfo.afOptParam, 0)
 
-        oOptimize = COptimizator.OptimizeMultiParams(moStops, False, oOptimizeDP, oSymbol, anSig, Nothing, Nothing, _
+        bOptimize = COptimizator.OptimizeMultiParams(moStops, False, oOptimizeDP, oSymbol, anSig, Nothing, Nothing, _
                                                      nTotRec, False, lStartRec, lNumRec, mnOptimizeBy, _
                                                      tSystemInfo.abOptimize, tSystemInfo.afMinParam, _
                                                      tSystemInfo.afMaxParam, tSystemInfo.afIncParam, tSystemInfo.afDefParam, _
                                                      tSystemInfo.afOptParam, tSystemInfo.oSystem.NumParameters, AddressOf SystemOptimizator, _
                                                      oArgsList)
 
-        Return oOptimize
+        Return bOptimize
 
     End Function
 

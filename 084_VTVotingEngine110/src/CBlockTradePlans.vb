@@ -148,14 +148,10 @@ Partial Public Class CBlockTradePlans
     Public Overrides Function Name() As String
         Dim sProcName As String = "Name"
         Dim sTrace As String = String.Empty
-        Dim sName As String
 
         Try
 
-            sName = BLOCK_NAME
-
-
-            Return sName
+            Return BLOCK_NAME
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)

@@ -836,9 +836,9 @@ Public Class CBlockVoting
         Dim nStopRec As Integer
         Dim nFutureIndex As Integer
         Dim nDataIndex As Integer
-        Dim nSigUp As Boolean
-        Dim nSigDown As Boolean
-        Dim nSigExit As Boolean
+        Dim bSigUp As Boolean
+        Dim bSigDown As Boolean
+        Dim bSigExit As Boolean
         Dim anTemp() As Short
         Dim nStopSig As Integer
 
@@ -846,17 +846,17 @@ Public Class CBlockVoting
 
         For nDataIndex = 0 To tData.nNumSig - 1
 
-            nSigUp = (tData.anSig(nDataIndex) And mnLongSigMask) <> 0
-            nSigDown = (tData.anSig(nDataIndex) And mnShortSigMask) <> 0
-            nSigExit = (tData.anSig(nDataIndex) And 4) <> 0
+            bSigUp = (tData.anSig(nDataIndex) And mnLongSigMask) <> 0
+            bSigDown = (tData.anSig(nDataIndex) And mnShortSigMask) <> 0
+            bSigExit = (tData.anSig(nDataIndex) And enuSignals.enuSignalsExit) <> 0
 
             ' Long wins over short and short over exit when one signal matches more than one mask.
             ' Exit is tested on bit 4 directly, not through a mask.
-            If nSigUp Then
+            If bSigUp Then
                 anTemp = anLong
-            ElseIf nSigDown Then
+            ElseIf bSigDown Then
                 anTemp = anShort
-            ElseIf nSigExit Then
+            ElseIf bSigExit Then
                 anTemp = anExit
             Else
                 anTemp = Nothing
@@ -910,9 +910,9 @@ Public Class CBlockVoting
                         ' Score arrays are indexed by absolute record, not by signal index, so
                         ' they must cover every record in the window. Track entries have no score
                         ' arrays and add no score.
-                        If nSigUp AndAlso (tData.anLongScore IsNot Nothing) Then
+                        If bSigUp AndAlso (tData.anLongScore IsNot Nothing) Then
                             anVotedScore(nIndex) = Math.Max(anVotedScore(nIndex), tData.anLongScore(nIndex))
-                        ElseIf nSigDown AndAlso (tData.anShortScore IsNot Nothing) Then
+                        ElseIf bSigDown AndAlso (tData.anShortScore IsNot Nothing) Then
                             anVotedScore(nIndex) = Math.Max(anVotedScore(nIndex), tData.anShortScore(nIndex))
                         End If
                     End If
@@ -946,7 +946,7 @@ Public Class CBlockVoting
                 If nNumLongs > 0 Then nType = enuSignals.enuSignalsLong
                 If nNumShorts > 0 Then nType = nType Or enuSignals.enuSignalsShort
                 If nNumExits > 0 Then nType = nType Or enuSignals.enuSignalsExit
-                Return CType(nType, Integer)
+                Return nType
             Case enuVoteMethod.enuAll
                 fPct = 1
                 ' All and percent divide by the number of passing sources, not by the signals at
@@ -1059,7 +1059,7 @@ Public Class CBlockVoting
             Return CInt(enuSignals.enuSignalsLong)
         ElseIf (nSig And mnShortSigMask) <> 0 Then
             Return CInt(enuSignals.enuSignalsShort)
-        ElseIf (nSig And 4) <> 0 Then
+        ElseIf (nSig And enuSignals.enuSignalsExit) <> 0 Then
             Return CInt(enuSignals.enuSignalsExit)
         Else
             Return 0

@@ -241,7 +241,7 @@ Partial Public Class CDP
         Dim dHigh As Single
         Dim dLow As Single
         Dim dClose As Single
-        Dim lVolume As Single
+        Dim fVolume As Single
         Dim lCount As Integer
 
 
@@ -278,7 +278,7 @@ Partial Public Class CDP
                 dOpen = mafOpen(lCount)
                 dHigh = mafHigh(lCount)
                 dLow = mafLow(lCount)
-                lVolume = mafVolume(lCount)
+                fVolume = mafVolume(lCount)
             Else
                 '''' Adding onto an existing child bar
                 If mafHigh(lCount) > dHigh Then
@@ -287,7 +287,7 @@ Partial Public Class CDP
                 If mafLow(lCount) < dLow Then
                     dLow = mafLow(lCount)
                 End If
-                lVolume = lVolume + mafVolume(lCount)
+                fVolume = fVolume + mafVolume(lCount)
             End If
 
             ' The close is overwritten on every bar, so the last one wins. A bar ends the child
@@ -298,7 +298,7 @@ Partial Public Class CDP
             If lCount < mlNumRec - 1 AndAlso _
                 oTradePeriodPC.MakeTradeDate(madDate(lCount + 1)) <> oTradePeriodPC.MakeTradeDate(madDate(lCount)) Then
                 '''' Last bar of week
-                Call oChildDP.AddBar(madDate(lCount), malTBO(lCount), dOpen, dHigh, dLow, dClose, lVolume, 0, False)
+                Call oChildDP.AddBar(madDate(lCount), malTBO(lCount), dOpen, dHigh, dLow, dClose, fVolume, 0, False)
                 dOpen = Single.NaN
             End If
 
@@ -309,7 +309,7 @@ Partial Public Class CDP
         If Not Single.IsNaN(dOpen) Then
             ''''' Last week was not completed
             '''' Last bar of week
-            Call oChildDP.AddBar(madDate(lCount - 1), malTBO(lCount - 1), dOpen, dHigh, dLow, dClose, lVolume, 0, False)
+            Call oChildDP.AddBar(madDate(lCount - 1), malTBO(lCount - 1), dOpen, dHigh, dLow, dClose, fVolume, 0, False)
         End If
 
         Call oChildDP.ResizeArrays(True, oChildDP.NumRec)

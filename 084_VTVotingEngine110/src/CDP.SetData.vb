@@ -456,8 +456,7 @@ Partial Public Class CDP
 
                 ' mlNumRec - lIndex is the number of records from the found one to the end.
                 ' With 10 records and lIndex 3, the value passed is 7.
-                Dim bReduce As Boolean = ReduceData(mlNumRec - lIndex)
-                Return bReduce
+                Return ReduceData(mlNumRec - lIndex)
             Finally
                 moDataLock.ReleaseWriterLock()
             End Try

@@ -105,7 +105,7 @@ Partial Public Class CDP
                 If Not moPeriod Is Nothing Then
                     ' Close dates are cleared only for periods that are not time-based; when there
                     ' is no period they are left untouched.
-                    If Not CType(moPeriod, IPeriod).TimeBased Then
+                    If Not moPeriod.TimeBased Then
                         madCloseDate = Nothing
                         ReDim madCloseDate(-1)
                     End If
@@ -560,7 +560,7 @@ Partial Public Class CDP
     ''' listed below.
     ''' </summary>
     Private Function GetSpreadSymbolPriceDate(ByVal oDp As IOTDP, ByVal nPriceType As enuPrice, ByVal dDate As Date) As Single
-        Dim fReturn As Single, nRec As Integer
+        Dim nRec As Integer
 
         If oDp Is Nothing Then
             Return 0
@@ -591,7 +591,7 @@ Partial Public Class CDP
                 Return oDp.OpenInt(nRec)
 
         End Select
-        Return fReturn
+        Return 0
     End Function
 
     Public Overrides ReadOnly Property PairPrice1(ByVal nPriceType As enuPrice, ByVal dDate As Date) As Single

@@ -227,15 +227,13 @@ Partial Public Class CDP
         ' allocated the arrays. Because it is a copy, callers cannot change the stored series,
         ' and bars added later do not appear in it.
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafClose Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafClose.Clone, Single())
-                Return afData
+                Return DirectCast(mafClose.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -250,15 +248,13 @@ Partial Public Class CDP
     ''' <remarks></remarks>
     Public Overrides Function ArrPairRatio() As Single()
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafRatios Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafRatios.Clone, Single())
-                Return afData
+                Return DirectCast(mafRatios.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -269,15 +265,13 @@ Partial Public Class CDP
 
     Public Overrides Function ArrDate() As Date()
         Dim sTrace As String = String.Empty
-        Dim adData() As Date
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If madDate Is Nothing Then Return Nothing
 
-                adData = DirectCast(madDate.Clone, Date())
-                Return adData
+                Return DirectCast(madDate.Clone, Date())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -288,15 +282,13 @@ Partial Public Class CDP
 
     Public Overrides Function ArrHigh() As Single()
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafHigh Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafHigh.Clone, Single())
-                Return afData
+                Return DirectCast(mafHigh.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -307,15 +299,13 @@ Partial Public Class CDP
 
     Public Overrides Function ArrLow() As Single()
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafLow Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafLow.Clone, Single())
-                Return afData
+                Return DirectCast(mafLow.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -326,15 +316,13 @@ Partial Public Class CDP
 
     Public Overrides Function ArrOpen() As Single()
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafOpen Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafOpen.Clone, Single())
-                Return afData
+                Return DirectCast(mafOpen.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
@@ -346,15 +334,13 @@ Partial Public Class CDP
     Public Overrides ReadOnly Property ArrOpenInt() As Single()
         Get
             Dim sTrace As String = String.Empty
-            Dim afData() As Single
 
             Try
                 moDataLock.AcquireReaderLock(TIMEOUT)
                 Try
                     If mafOpenInt Is Nothing Then Return Nothing
 
-                    afData = DirectCast(mafOpenInt.Clone, Single())
-                    Return afData
+                    Return DirectCast(mafOpenInt.Clone, Single())
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
@@ -367,15 +353,13 @@ Partial Public Class CDP
     Public Overrides ReadOnly Property ArrTBO() As Integer()
         Get
             Dim sTrace As String = String.Empty
-            Dim alData() As Integer
 
             Try
                 moDataLock.AcquireReaderLock(TIMEOUT)
                 Try
                     If malTBO Is Nothing Then Return Nothing
 
-                    alData = DirectCast(malTBO.Clone, Integer())
-                    Return alData
+                    Return DirectCast(malTBO.Clone, Integer())
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
@@ -387,15 +371,13 @@ Partial Public Class CDP
 
     Public Overrides Function ArrVolume() As Single()
         Dim sTrace As String = String.Empty
-        Dim afData() As Single
 
         Try
             moDataLock.AcquireReaderLock(TIMEOUT)
             Try
                 If mafVolume Is Nothing Then Return Nothing
 
-                afData = DirectCast(mafVolume.Clone, Single())
-                Return afData
+                Return DirectCast(mafVolume.Clone, Single())
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try

@@ -719,7 +719,7 @@ Public Class CSignalWithStops
             End If
         Next ii
 
-        Return CType(CInt(-1), enuPCDChartZone)
+        Return enuPCDChartZone.enuChartZoneNone
     End Function
 
     'PURPOSE: Get the point where the two segments intersect
@@ -1921,7 +1921,7 @@ Public Class CSignalWithStops
             'Get actual signal spec (always Window signal on unclipped screen DCs)
             nBoxW = mfDevX3 - mfDevX2
             nBoxH = System.Math.Abs(mfDevY2 - mfDevY1)
-            If mPlotArea = -1 Then
+            If mPlotArea = enuPCDChartZone.enuChartZoneNone Then
                 mPlotArea = enuPCDChartZone.enuChartZonePriceScale
             End If
 
@@ -2515,8 +2515,6 @@ Public Class CSignalWithStops
     End Function
 
     Private Function GetLineColor(ByVal nSignal As enuSignals) As Integer
-        Dim nColor As Integer
-
         Select Case nSignal
             Case enuSignals.enuSignalsReinforcingLong    'Vivid green
                 Return moPicture.Palette(enuPCDPalette.enuPalSigLong) Or &HFF000000
@@ -2526,8 +2524,7 @@ Public Class CSignalWithStops
                 Dim nAlpha As Integer = (moPicture.Palette(enuPCDPalette.enuPalBackground) And &HFF000000)
                 Dim nValue As Integer = (moPicture.Palette(enuPCDPalette.enuPalBackground) And &HFFFFFF)
 
-                nColor = ((Not nValue) And &HFFFFFF) Or nAlpha
-                Return nColor
+                Return ((Not nValue) And &HFFFFFF) Or nAlpha
         End Select
     End Function
 
@@ -2740,7 +2737,7 @@ Public Class CSignalWithStops
                     CType(moDP, CNSDPBase).Periodicity, _
                     CType(moDP, CNSDPBase).Compression, _
                     "", _
-                enuPlotType.enuPlotTypeStops, CType(-1, enuPCDChartZone))
+                enuPlotType.enuPlotTypeStops, enuPCDChartZone.enuChartZoneNone)
                 moPlot.Name = "CSignalWithStops"
             Else
                 moPlot.Terminate(True)

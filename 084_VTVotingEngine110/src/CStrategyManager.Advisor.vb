@@ -46,7 +46,7 @@ Partial Public Class CStrategyManager
         Dim oExitOrder As COrderStrategy
         Dim i As Integer
         Dim k As Integer
-        Dim lDispSym As String
+        Dim sDispSym As String
         Dim sLongSignal2 As String = Nothing
         Dim sShortSignal2 As String = Nothing
 
@@ -73,9 +73,9 @@ Partial Public Class CStrategyManager
             ' Only forex and currency-index symbols get the current culture's currency symbol in
             ' front of prices and values. All other symbols show bare numbers.
             If oSignals.SymbolType = enuSymbolType.enuSymbolTypeForex Or oSignals.SymbolType = enuSymbolType.enuSymbolTypeIndex Then
-                lDispSym = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
+                sDispSym = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencySymbol
             Else
-                lDispSym = ""
+                sDispSym = ""
             End If
 
             ' Every enabled order is checked and later matches overwrite earlier ones. The last
@@ -229,11 +229,11 @@ Partial Public Class CStrategyManager
                     If Not bNotFilled Then
                         If blnMultiplePositions AndAlso bIsCashTrade Then
                             sLongSignal = sLongSignal & "Entry Value:" & vbCrLf
-                            sLongSignal2 = sLongSignal2 & lDispSym & oEntryOrder.fEntryValue & vbCrLf
+                            sLongSignal2 = sLongSignal2 & sDispSym & oEntryOrder.fEntryValue & vbCrLf
 
                         ElseIf blnMultiplePositions Then
                             sLongSignal = sLongSignal & "Entry Price:" & vbCrLf
-                            sLongSignal2 = sLongSignal2 & lDispSym
+                            sLongSignal2 = sLongSignal2 & sDispSym
                             If Not oEntryOrder.aoOrderTradePlan Is Nothing AndAlso oEntryOrder.aoOrderTradePlan.Length > 0 Then
                                 ' For pair trading the price is the spread of the first two plan
                                 ' legs, so the plan needs at least two entries. Both weights are
@@ -315,11 +315,11 @@ Partial Public Class CStrategyManager
                     If Not bNotFilled Then
                         If bIsCashTrade Then
                             sShortSignal = sShortSignal & "Entry Value:" & vbCrLf
-                            sShortSignal2 = sShortSignal2 & lDispSym & oExitOrder.fEntryValue & vbCrLf
+                            sShortSignal2 = sShortSignal2 & sDispSym & oExitOrder.fEntryValue & vbCrLf
 
                         Else
                             sShortSignal = sShortSignal & "Entry Price:" & vbCrLf
-                            sShortSignal2 = sShortSignal2 & lDispSym
+                            sShortSignal2 = sShortSignal2 & sDispSym
                             If Not oExitOrder.aoOrderTradePlan Is Nothing AndAlso oExitOrder.aoOrderTradePlan.Length > 0 Then
                                 If oDP.IsPairTrader Then
                                     sShortSignal2 = sShortSignal2 & (CUtility.CalculateSpreadValue(oExitOrder.aoOrderTradePlan(0).fPrice, oExitOrder.aoOrderTradePlan(1).fPrice, _
@@ -353,11 +353,11 @@ Partial Public Class CStrategyManager
                         End If
                         If bIsCashTrade Then
                             sShortSignal = sShortSignal & "Exit Value:" & vbCrLf
-                            sShortSignal2 = sShortSignal2 & lDispSym & oExitOrder.fExitValue & vbCrLf
+                            sShortSignal2 = sShortSignal2 & sDispSym & oExitOrder.fExitValue & vbCrLf
 
                         Else
                             sShortSignal = sShortSignal & "Exit Price:" & vbCrLf
-                            sShortSignal2 = sShortSignal2 & lDispSym
+                            sShortSignal2 = sShortSignal2 & sDispSym
                             If Not oExitOrder.aoOrderTradePlan Is Nothing AndAlso oExitOrder.aoOrderTradePlan.Length > 0 Then
                                 If oDP.IsPairTrader Then
                                     ' The exit spread uses the last two plan legs, but the pair
@@ -390,7 +390,7 @@ Partial Public Class CStrategyManager
                         sShortSignal = sShortSignal & "Margin:" & vbCrLf
                         ' Margin is shown only for cash trades and is computed over the exit
                         ' order's trade plan.
-                        sShortSignal2 = sShortSignal2 & lDispSym & CSng(CTradeStats.Margin(oExitOrder.aoOrderTradePlan, 1, oDP.Symbol, oDP.Country, oDP.Exchange)) & vbCrLf
+                        sShortSignal2 = sShortSignal2 & sDispSym & CSng(CTradeStats.Margin(oExitOrder.aoOrderTradePlan, 1, oDP.Symbol, oDP.Country, oDP.Exchange)) & vbCrLf
                     End If
                     Dim fProfitPercent As Single
                     Dim sLine As String
@@ -448,7 +448,7 @@ Partial Public Class CStrategyManager
                     Dim advisorForm As New frmVotingAdvisor(sTitle, _
                                     sShortSignal, sShortSignal2, nSign, nADV, _
                                     oEntryOrder, oExitOrder, _
-                                    oDP, lDispSym)
+                                    oDP, sDispSym)
                     advisorForm.ShowDialog()
                 End If
             End If

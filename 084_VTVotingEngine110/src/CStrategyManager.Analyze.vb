@@ -114,7 +114,7 @@ Partial Public Class CStrategyManager
                             ' Strategies are matched to the selection by UniqueID, ignoring
                             ' case.
                             For lBeginTestIndex = 0 To tSettings.asStrategies.Length - 1
-                                If StrComp(CStr(tSettings.asStrategies(lBeginTestIndex)), oStrategy.UniqueID, CompareMethod.Text) = 0 Then
+                                If StrComp(tSettings.asStrategies(lBeginTestIndex), oStrategy.UniqueID, CompareMethod.Text) = 0 Then
                                     bIsActive = True
                                     Exit For
 

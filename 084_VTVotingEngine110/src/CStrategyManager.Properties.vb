@@ -197,7 +197,7 @@ Partial Public Class CStrategyManager : Inherits CStrategyBlockBase : Implements
 
             Dim oSettings As TypeAnalyzeSettings
 
-            goProfile.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, oSettings)
+            goProfile.GetAnalyzeSettings(Nothing, enuPeriodicity.enuPeriodInvalid, 0, oSettings)
             ' Both conditions are needed: a floating backtest with LenFT > 0. A floating backtest
             ' with LenFT = 0, or a fixed one with any LenFT, returns False.
             If (oSettings.bFloatingBacktest AndAlso oSettings.nLenFT > 0) = False Then

@@ -410,7 +410,7 @@ Partial Public Class CStrategyManager
 
             ' Only stop plots are drawn; any other plot type does nothing.
             If oPlot.PlotType = enuPlotType.enuPlotTypeStops Then
-                goWorld.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
+                goWorld.GetAnalyzeSettings(Nothing, enuPeriodicity.enuPeriodInvalid, 0, tSettings)
 
                 'base class, use all symbols
                 If Len(sUniqueID) = 0 Then

@@ -526,7 +526,7 @@ Public Class CTesting
                End If
             End If
             oIni.SaveData("Test_" & i, "Double_" & j, 65323432.23 + CType(j, Double))
-            If oIni.LoadData("Test_" & i, "Double_" & j, CType(1.25, Double)) <> 65323432.23 + CType(j, Double) Then
+            If oIni.LoadData("Test_" & i, "Double_" & j, 1.25) <> 65323432.23 + CType(j, Double) Then
                nNumFailed += 1
                If bErrorOnFailure Then
                   Err.Raise(-1, "TestINILoadSave", "Data type DOUBLE could not be saved or loaded.")

@@ -612,7 +612,6 @@ Partial Public Class CTradeScope
 
     Public Function Analyze(ByVal oDP As ZenveLor.COTDPBase, ByVal bSymbol As Boolean, ByVal nRec As Integer, ByRef oResult As CTradeScopeResult) As Integer
         Dim oDailyDP As ZenveLor.CNSDPBase
-        Dim nNumSamples As Integer
         Dim afData(,) As Single
         Dim abMissing(,) As Boolean
         Dim sNativeInfo As String = String.Empty
@@ -638,9 +637,7 @@ Partial Public Class CTradeScope
                 Return 0
             End If
 
-            nNumSamples = CalculateScope(oDP, oDailyDP, bSymbol, afData, nRec, True, oResult)
-
-            Return nNumSamples
+            Return CalculateScope(oDP, oDailyDP, bSymbol, afData, nRec, True, oResult)
 
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)

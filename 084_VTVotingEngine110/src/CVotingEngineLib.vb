@@ -969,22 +969,22 @@ Public Class CVotingEngineLib
         Try
             Dim oHandle As ObjectHandle
             Dim oNS As CMeasurementBase
-            Dim sMZ2Path As String
+            Dim sPath As String
 
-            sMZ2Path = CStr(gcolAllMeasurementsPath(sProgID))
-            If sMZ2Path Is Nothing Then sMZ2Path = FindPathByClassName(gcolAllMeasurementsPath, sProgID, sProgID)
+            sPath = CStr(gcolAllMeasurementsPath(sProgID))
+            If sPath Is Nothing Then sPath = FindPathByClassName(gcolAllMeasurementsPath, sProgID, sProgID)
 
-            If Not sMZ2Path Is Nothing Then
+            If Not sPath Is Nothing Then
                 'Create the object
                 Try
                     If StrComp(Left(sProgID, "VBAMeasurement.".Length), "VBAMeasurement.", vbTextCompare) = 0 Then
-                        Return New CVBAMeasurement(sMZ2Path)
+                        Return New CVBAMeasurement(sPath)
                     Else
-                        oHandle = Activator.CreateInstanceFrom(sMZ2Path, sProgID)
+                        oHandle = Activator.CreateInstanceFrom(sPath, sProgID)
                         Return CType(oHandle.Unwrap(), CMeasurementBase)
                     End If
                 Catch ex As System.Exception
-                    Log("CreatePlottableObject(" & sProgID & "): Invalid version detected of: '" & sMZ2Path & "'!")
+                    Log("CreatePlottableObject(" & sProgID & "): Invalid version detected of: '" & sPath & "'!")
                     Throw New CException(Err.Number, Err.Description, ex)
                 End Try
             Else
@@ -1062,7 +1062,6 @@ Public Class CVotingEngineLib
     Private Shared Function FindPathByClassName(ByVal colPlottable As SortedList, ByVal sClassName As String, ByRef sProgId As String) As String
         Dim nCount As Integer
         Dim sTmp As String
-        Dim sMZ2Path As String = Nothing
 
         sTmp = sProgId
         sProgId = ""
@@ -1071,11 +1070,9 @@ Public Class CVotingEngineLib
         For nCount = 0 To colPlottable.Count - 1
             sProgId = DirectCast(colPlottable.GetKey(nCount), String)
             If String.Compare(sProgId, sClassName, True) = 0 Then
-                sMZ2Path = DirectCast(colPlottable.GetByIndex(nCount), String)
-                Return sMZ2Path
+                Return DirectCast(colPlottable.GetByIndex(nCount), String)
             ElseIf String.Compare(Right(sProgId, sClassName.Length), sClassName, True) = 0 Then
-                sMZ2Path = DirectCast(colPlottable.GetByIndex(nCount), String)
-                Return sMZ2Path
+                Return DirectCast(colPlottable.GetByIndex(nCount), String)
             End If
         Next
 

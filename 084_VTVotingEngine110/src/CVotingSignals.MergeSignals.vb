@@ -502,7 +502,7 @@ Partial Public Class CVotingSignals
                     ' No destination order falls in the range, so source orders are appended,
                     ' except when the last existing order's exit execution is 496, in which case
                     ' nothing is merged.
-                    If nNumOrders > 0 AndAlso Me.aoOrders(nNumOrders - 1).nExitExecution = CType(496, enuStops) Then
+                    If nNumOrders > 0 AndAlso Me.aoOrders(nNumOrders - 1).nExitExecution = enuStops.enuStopEndOfData Then
                         Exit Sub
                     Else
                         nDstStartOrder = nNumOrders

@@ -134,8 +134,8 @@ Friend Class ctlAIStats
             Else
                 ' Bin labels are 1-based, so bin 0 shows "1".
                 oStatRows("Bin Value") = nBin + 1
-                oStatRows("Low Value") = CSng(tVariableStats.afBinLow(nBin))
-                oStatRows("High Value") = CSng(tVariableStats.afBinHigh(nBin))
+                oStatRows("Low Value") = tVariableStats.afBinLow(nBin)
+                oStatRows("High Value") = tVariableStats.afBinHigh(nBin)
             End If
             oStatRows("Median") = tVariableStats.afMedian(nBin)
             oStatRows("Avg Target") = tVariableStats.afAvg(nBin)

@@ -19,7 +19,7 @@ Friend Class ctlBlockARM2R2Probe
         Dim tP As New VelnoMex.CPeriod(oDP.Periodicity, oDP.Compression)
         Dim anRecs() As Integer      'Unused Parameter
         Dim anNeedRSI() As Integer      'Unused Parameter
-        Dim nSigNeededMotive As VelnoMex.modSignals.enuSigSign = 0    'Could be unbenoticed, inferred + / -
+        Dim nSigNeededMotive As VelnoMex.modSignals.enuSigSign = VelnoMex.modSignals.enuSigSign.enuNone    'Could be unbenoticed, inferred + / -
         Dim psCurColor As String
         With New VTVotingEngineResource110.VotingEngineResource()
             Dim nVotingTrack As New CVotingSignals.TypeTrack(oSignals, tP, anRecs, anNeedRSI)
@@ -41,24 +41,24 @@ Friend Class ctlBlockARM2R2Probe
                 ' Knowledge-base text comes first. If a sign was found but no output came back,
                 ' the no-match text is shown.
                 lblArm2R2.Text = tARM2Output.skbInfo
-            ElseIf ((nVotedSignal = 0) And (nSigNeededMotive = 0)) Then
+            ElseIf ((nVotedSignal = VelnoMex.modSignals.enuSigSign.enuNone) And (nSigNeededMotive = VelnoMex.modSignals.enuSigSign.enuNone)) Then
                 lblArm2R2.Text = "No signal."
             Else
                 lblArm2R2.Text = "Unable to find a knowledgebase match."
             End If
             ' Sign 1 shows Long and -1 shows Short; with no sign and no vote the picture keeps its
             ' current image.
-            If nSigNeededMotive = 1 Then
+            If nSigNeededMotive = VelnoMex.modSignals.enuSigSign.enuLong Then
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 ' The name must match the embedded resource name exactly, or the stream is Nothing
                 ' and FromStream fails.
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
                 ShowIcon(istream)
-            ElseIf nSigNeededMotive = -1 Then
+            ElseIf nSigNeededMotive = VelnoMex.modSignals.enuSigSign.enuShort Then
                 Dim cResGraph As New VTVotingEngineResource110.VotingEngineResource()
                 Dim istream As System.IO.Stream = cResGraph.GetType().Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
                 ShowIcon(istream)
-            ElseIf nVotedSignal <> 0 Then
+            ElseIf nVotedSignal <> VelnoMex.modSignals.enuSigSign.enuNone Then
                 'Two Cases, Now, if it voted for a signal and there just wasn' a K-B Entry, Use and X (Note, this shouldn't happen as
                 'ListboxItemsToTag should now be throwing out too low of probabilities)
                 'Or a true property 'Show arrow when no active, but voted' Trigger should be setup

@@ -20,7 +20,7 @@ Friend Class ctlBlockARM2R3Probe
     Friend Sub SetupVoteProbe(ByVal oDP As CNSDPBase, ByVal oSignals As CVotingSignalsBase, ByVal nRec As Integer, ByVal tARM2Output As CARM2KB.ARM2_KBOutput, ByVal nVotedSignal As modSignals.enuSigSign)
 
         Dim oPeriod As New VelnoMex.CPeriod(oDP.Periodicity, oDP.Compression)
-        Dim nSignal As modSignals.enuSigSign = 0
+        Dim nSignal As modSignals.enuSigSign = modSignals.enuSigSign.enuNone
         Dim oRM As New VotingEngineResource
         Dim oStream As IO.Stream
         Dim oTT As New CVotingSignals.TypeTrack(oSignals, oPeriod, Nothing, Nothing)
@@ -42,7 +42,7 @@ Friend Class ctlBlockARM2R3Probe
         ' no-match text is shown.
         If Not tARM2Output Is Nothing Then
             lblArm2R3.Text = tARM2Output.skbInfo
-        ElseIf nVotedSignal = 0 And nSignal = 0 Then
+        ElseIf nVotedSignal = modSignals.enuSigSign.enuNone And nSignal = modSignals.enuSigSign.enuNone Then
             lblArm2R3.Text = "No signal."
         Else
             lblArm2R3.Text = "Unable to find a knowledgebase match."
@@ -51,13 +51,13 @@ Friend Class ctlBlockARM2R3Probe
 
         ' X marks a vote with no sign on this bar. With neither a sign nor a vote, the previous
         ' icon stays.
-        If nSignal = 1 Then
+        If nSignal = modSignals.enuSigSign.enuLong Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Long.ico")
             ShowIcon(oStream)
-        ElseIf nSignal = -1 Then
+        ElseIf nSignal = modSignals.enuSigSign.enuShort Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.Short.ico")
             ShowIcon(oStream)
-        ElseIf Not (nVotedSignal = 0) Then
+        ElseIf Not (nVotedSignal = modSignals.enuSigSign.enuNone) Then
             oStream = oRM.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource110.X.ico")
             ShowIcon(oStream)
         End If

@@ -163,7 +163,7 @@ Friend Class ctlBlockConfirmation
         Try
 
             'allow only numeric tolerance
-            If ((e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> ChrW(8)) Then e.Handled = True
+            If ((e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> ControlChars.Back) Then e.Handled = True
 
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSTACK)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sSTACK, True)

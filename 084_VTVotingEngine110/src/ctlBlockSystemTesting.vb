@@ -238,12 +238,12 @@ Friend Class ctlBlockSystemTesting
             ElseIf (tdbSystems.SelectedRows.Count = 0) Then
                 MsgBox(TL("Select a system, which you would to delete."), , TL("No system selected"))
             Else
-                Dim nEnabled As Boolean
+                Dim bEnabled As Boolean
                 Dim nExist As DataView, nNumber As Integer
                 Dim nRow As Integer, sBaseSystem As String, sName As String, sNewName As String, sDescription As String, sNewDescription As String
                 nRow = tdbSystems.SelectedRows.Item(0)
                 sBaseSystem = tdbSystems.Columns("SystemBaseName").CellValue(nRow)
-                nEnabled = tdbSystems.Columns("Enabled").CellValue(nRow)
+                bEnabled = tdbSystems.Columns("Enabled").CellValue(nRow)
                 sName = tdbSystems.Columns("Name").CellValue(nRow)
                 sDescription = tdbSystems.Columns("Description").CellValue(nRow)
                 nExist = New DataView(mdtSystems)
@@ -266,8 +266,8 @@ Friend Class ctlBlockSystemTesting
                 If (mbConfirmationDisplay) Then
                     ' mdvSystems is sorted on "Enabled DESC, Name ASC" in confirmation display, so
                     ' Find needs both keys there. The copy takes Enabled from the source row, so
-                    ' nEnabled matches it.
-                    nRow = mdvSystems.Find(New Object() {nEnabled, sNewName})
+                    ' bEnabled matches it.
+                    nRow = mdvSystems.Find(New Object() {bEnabled, sNewName})
                 Else
                     nRow = mdvSystems.Find(sNewName)
                 End If

@@ -482,8 +482,8 @@ Partial Public Class ctlStrategyFlowChart
             tPeriodicity = oDP.Periodicity
 
             'Loop through the tracks
-            nFirstSig = 0
-            nSecondSig = 0
+            nFirstSig = enuSignals.enuSignalsNone
+            nSecondSig = enuSignals.enuSignalsNone
             If Not oSignals.HasVote Then
                 nTracks = oSignals.NumTracks(tPeriodicity, nCompression)
                 For nTrack = 0 To nTracks - 1
@@ -496,7 +496,7 @@ Partial Public Class ctlStrategyFlowChart
                         If (CInt(nRecs.GetValue(nTotal)) = nRec) And (bHasVote Or bIntraDayOrders) Then
 
                             nVoteSignal = SignalEnum(nSig.GetValue(nTotal))
-                            If nFirstSig = 0 Then
+                            If nFirstSig = enuSignals.enuSignalsNone Then
                                 nFirstSig = nVoteSignal
                             Else
                                 nSecondSig = nVoteSignal

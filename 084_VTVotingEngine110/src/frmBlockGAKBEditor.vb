@@ -875,7 +875,7 @@ Friend Class frmBlockGAKBEditor
                     ' Reorders the rules table in blocks of 5000 rows. For example, 12000 rules
                     ' gives floor(2.4) + 1 = 3 blocks. The connection stays closed while
                     ' ReorderTable opens the file by path.
-                    For i = 1 To CInt(Math.Floor(CDbl(CountRules(0) / CDbl(nReorderBlockSize))) + 1)
+                    For i = 1 To CInt(Math.Floor(CountRules(0) / CDbl(nReorderBlockSize)) + 1)
                         Call ReorderTable(sRulesTable, i, nReorderBlockSize, msPath, False)
                     Next
 
@@ -1230,7 +1230,7 @@ Friend Class frmBlockGAKBEditor
                 If nTotalRules > 0 And nType = 0 Then
                     ' Usage is the share of rules that do not leave this gene at -1. For example,
                     ' 1000 rules with 750 at -1 gives 25.
-                    fUsage(i) = CSng(100 * (1 - CDbl(CountRules(i) / nTotalRules)))
+                    fUsage(i) = CSng(100 * (1 - CountRules(i) / nTotalRules))
                     If fUsage(i) > fMaxUsage Then fMaxUsage = fUsage(i)
                     Call CalculateStats(i, False, 0.0F, fFitness(i), 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F, 0.0F)
                     If fFitness(i) > fMaxFitness Then fMaxFitness = fFitness(i)
@@ -1317,14 +1317,14 @@ Friend Class frmBlockGAKBEditor
                         ' A gene is picked only when it falls below every checked threshold. With
                         ' no rules, the usage division gives NaN, the comparison is false, and no
                         ' gene is picked by usage.
-                        If fFitness < fMaxFitness And CSng(100 * (1 - CDbl(CountRules(i) / nTotalRules))) < fMaxUsage Then
+                        If fFitness < fMaxFitness And CSng(100 * (1 - CountRules(i) / nTotalRules)) < fMaxUsage Then
                             ReDim Preserve anDelGene(nDelIndex)
                             anDelGene(nDelIndex) = i
                             nDelIndex += 1
                         End If
 
                     ElseIf chkUsage.Checked Then
-                        If CSng(100 * (1 - CDbl(CountRules(i) / nTotalRules))) < fMaxUsage Then
+                        If CSng(100 * (1 - CountRules(i) / nTotalRules)) < fMaxUsage Then
                             ReDim Preserve anDelGene(nDelIndex)
                             anDelGene(nDelIndex) = i
                             nDelIndex += 1

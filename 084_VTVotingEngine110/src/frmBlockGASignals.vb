@@ -729,7 +729,7 @@ Friend Class frmBlockGASignals
     ''' </summary>
     Private Function ValidateInput(ByVal nInput As Integer) As Boolean
         Dim nValue As Integer
-        Dim sValue As Single
+        Dim fValue As Single
 
         ' The target editor is validated first and shows its own messages.
         If Not Me.ctlAITarget1.ValidateInput() Then
@@ -766,8 +766,8 @@ Friend Class frmBlockGASignals
                 MsgBox(ZenveLor.modLocalize.TL("The 'Hits' value needs to be a numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
             Else
-                sValue = CSng(txtHitRate.Text)
-                If sValue < 0 Then
+                fValue = CSng(txtHitRate.Text)
+                If fValue < 0 Then
                     MsgBox(ZenveLor.modLocalize.TL("The 'HitRate' value needs to be a positive value!"), MsgBoxStyle.Exclamation, BLOCK)
                     Exit Function
                 End If
@@ -801,9 +801,9 @@ Friend Class frmBlockGASignals
                 MsgBox(ZenveLor.modLocalize.TL("The 'Uniqueness' value needs to be a numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
             Else
-                sValue = CSng(txtUniqueness.Text)
+                fValue = CSng(txtUniqueness.Text)
                 ' Both ends are allowed, so 0 and 100 are valid.
-                If sValue < 0 OrElse sValue > 100 Then
+                If fValue < 0 OrElse fValue > 100 Then
                     MsgBox(ZenveLor.modLocalize.TL("The 'Uniqueness' value needs to be between 0 and 100!"), MsgBoxStyle.Exclamation, BLOCK)
                     Exit Function
                 End If
@@ -872,8 +872,8 @@ Friend Class frmBlockGASignals
             MsgBox(ZenveLor.modLocalize.TL("The 'Mutation Rate' value needs to be a numeric value!"), MsgBoxStyle.Exclamation, BLOCK)
             Exit Function
         Else
-            sValue = CSng(txtMutation.Text)
-            If sValue < 0 Or sValue > 100 Then
+            fValue = CSng(txtMutation.Text)
+            If fValue < 0 Or fValue > 100 Then
                 MsgBox(ZenveLor.modLocalize.TL("The 'Mutation Rate' value needs to be between 0% and 100%."), MsgBoxStyle.Exclamation, BLOCK)
                 Exit Function
             End If

@@ -450,15 +450,15 @@ Friend Class frmBlockScoreAnalysis
         Dim sError As String = String.Empty
         Dim nIndex As Integer
         Dim nParam As Integer
-        Dim anValue As Single
+        Dim fValue As Single
 
         Try
             If TypeOf sender Is HScrollBar Then
                 nIndex = CInt(CType(sender, HScrollBar).Tag)
                 nParam = manRangeParam(nIndex)
 
-                anValue = CType(sender, HScrollBar).Value
-                maoRangeEdit(nIndex).Text = Format(anValue, "0")
+                fValue = CType(sender, HScrollBar).Value
+                maoRangeEdit(nIndex).Text = Format(fValue, "0")
                 maoRangeEdit(nIndex).Refresh()
 
             End If
