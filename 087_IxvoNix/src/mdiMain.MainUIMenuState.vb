@@ -370,7 +370,7 @@ Partial Public Class mdiMain
 
         mnuHelpDalrizaClub.Visible = bNClub
 
-        'DO NOT MAKE VISIBLE THIS YET -- get stabilized first (see VT-542)
+        'DO NOT MAKE VISIBLE THIS YET -- get stabilized first
         mnuEditServerSettings.Visible = False
         mnuToolsSeparator1.Visible = False
         mnuToolsEnableGeometryServer.Visible = False
@@ -434,7 +434,7 @@ Partial Public Class mdiMain
         ' This button stays hidden whatever the edition.
         ToolStripButtonSwitchPrivoTra.Visible = False
 
-        '8/7/07 - VT-942 - Enable columns depending on profile setting
+        '8/7/07 - Enable columns depending on profile setting
         'CPRM can change absmax from 4 to 6 column timeframes
         mnuPopupColumnsSTime1PD.Visible = bCPRM6
         mnuPopupColumnsSTime1Pat.Visible = bCPRM6
@@ -611,7 +611,7 @@ Partial Public Class mdiMain
 
     End Sub
 
-    '8/13/08 - partner submitted additional interval for NB-791
+    '8/13/08 - partner submitted additional interval
     'Make sure OnClientPositionsChanged and PopupColumnInitalized are both done before this code is called
     Public Sub SetEnabledTimeframes(ByRef asTimeframeCaptions() As String) Implements IVTMDIMainUI.SetEnabledTimeframes
         Dim sNativeError As String = String.Empty
@@ -681,7 +681,7 @@ Partial Public Class mdiMain
         End If
     End Sub
 
-    ''9/30/11     VT-5202 - prepare the Test Menu based on environment
+    ''9/30/11     prepare the Test Menu based on environment
     Private Sub IVTMDIMainUI_InitializeTestMenus(ByRef asProgIDs() As String) Implements IVTMDIMainUI.InitializeTestMenus
         Dim nIndex As Integer, oMenuItem As ToolStripItem
 
