@@ -528,11 +528,11 @@ Public Class CAlertManager
         ' requested periodicity. A calculated time-based period uses its own base. All others
         ' build on their base periodicity.
         If uPeriod.BasePeriodicity = enuPeriodicity.enuPeriodInvalid Then
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, CType(1, enuPeriodicity), 1, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, enuPeriodicity.enuPeriodMinutes, 1, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
         ElseIf uPeriod.TimeBased AndAlso uPeriod.Calculated Then
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, uPeriod.BasePeriodicity, uPeriod.BaseCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, uPeriod.BasePeriodicity, uPeriod.BaseCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
         Else
-            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, CType(-100, enuPeriodicity), False, Nothing)
+            nBaseTP = goTradePeriodMgr.GetReferenceEx(sSymbol, sCountry, sExchange, nPeriodicity, nCompression, uPeriod.BasePeriodicity, uPeriod.BaseCompression, enuNSTimeZone.enuTZSystem, 0, enuPeriodicity.enuPeriodInvalid, False, Nothing)
         End If
 
         dSigDate = nBaseTP.MakeTradeDate(Now)
@@ -616,7 +616,7 @@ Public Class CAlertManager
         Try
             ' A periodicity of -100 means the current chart's periodicity and compression are
             ' used.
-            If nPeriodicity = -100 Then moOTUtility.GetCurrentPC(nPeriodicity, nCompression)
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid Then moOTUtility.GetCurrentPC(nPeriodicity, nCompression)
             moOTUtility.ReplaceChart(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, False)
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & _
@@ -697,7 +697,7 @@ Public Class CAlertManager
 
         ' A value check needs data, so only a new signal can run without it. A Nothing oData
         ' selects the all-symbols bucket.
-        If CBool(oData Is Nothing) And Not bNewSignal Then Return
+        If oData Is Nothing And Not bNewSignal Then Return
 
         If Not oData Is Nothing Then
             sKey = CAlertUtil.CollectionKey(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType)

@@ -1904,7 +1904,7 @@ Partial Public Class CBrokerManager
 		'Returns:     none
 		'*******************************************************************************
 
-		'Fix for #2080: changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
+		'Changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
 		If sBroker IsNot Nothing AndAlso InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			goProcess.ProcessMajor = TL("Connection made to '%1'.", sBroker)
 			CLogUtils.LogIt(String.Format("{0}: Connection established.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
@@ -1921,7 +1921,7 @@ Partial Public Class CBrokerManager
 		'Returns:     none
 		'*******************************************************************************
 
-		'Fix for #2080: changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
+		'Changed from  "Paper" to "Paper" + Elite.  sBroker returns as "Paper" now, which caused the if to fail
 		If sBroker IsNot Nothing AndAlso InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			goProcess.ProcessMajor = TL("Disconnected from '%1'.", sBroker)
 			CLogUtils.LogIt(String.Format("{0}: Disconnected.", sBroker), CLogUtils.enuLogFrequency.enuNormal)
@@ -1946,7 +1946,7 @@ Partial Public Class CBrokerManager
 		'Returns: Nothing
 		'*******************************************************************************
 
-		'Fix for #2080 - added + "Elite' at the end to the need to add 'Paper' + 'Elite'
+		'Added + "Elite' at the end to the need to add 'Paper' + 'Elite'
 		If InStr(sBroker, "Paper", CompareMethod.Text) <= 0 Then
 			If bSucceeded Then
 				goProcess.ProcessMajor = TL("Successful login made to '%1'.", sBroker)
@@ -2989,16 +2989,13 @@ Partial Public Class CBrokerManager
 		'Parameters: INPUT: symbol information, OUTPUT: account name
 		'Returns: Table containing any published trades
 		'******************************************************************************
-		Dim dtbl As DataTable
 		Dim sError As String
 
 		' Throws ApplicationException when the server cannot be reached, so callers must handle
 		' it.
 		If ValidateEliteTraderConnection(True, sError) = False Then Throw New ApplicationException(TL("Can't connect to the Elite server.") & vbNewLine & sError)
 
-		dtbl = moEliteTraderManager.GetTradeViewSymbolData(oSymbol, nDirection)
-
-		Return dtbl
+		Return moEliteTraderManager.GetTradeViewSymbolData(oSymbol, nDirection)
 	End Function
 
 	Friend Sub GetTradeViewTraderData(ByVal nCustNum As Integer, ByRef tradingData As DataTable, _

@@ -330,12 +330,10 @@ Public Class CDataManager
                                         ByVal nSymbolType As ZenveLor.enuSymbolType) _
                                         As ZenveLor.IOTRTData _
                                         Implements ZenveLor.IDataManager.GetDataObject
-        Dim oRTData As IOTRTData
         Dim sKey As String
         sKey = Me.Key(sSymbol, sCountry, sExchange, nSymbolType)
         If (mcolDataObjects.ContainsKey(sKey)) Then
-            oRTData = mcolDataObjects(sKey)
-            Return oRTData
+            Return mcolDataObjects(sKey)
         End If
         Return Nothing
     End Function

@@ -59,26 +59,26 @@ Friend Partial Class CLabControl
 
     Private Sub ILabControl_StartLabSession(ByVal sAccountName As String, ByVal dStartDate As DateTime, ByVal dStartingCapital As Double) Implements ILabControl.StartLabSession
 
-        Dim znOMI As ZenveLor.ICommissions
+        Dim oCommissions As ZenveLor.ICommissions
 
         mdStartBalance = dStartingCapital
 
         ' Lab commissions are fixed, not read from settings. For stocks 0.01 per unit with the
         ' absolute reference, 100 shares cost 1.00.
-        znOMI = New VelnoMex.CCommissions
-        znOMI.MaxCommissionEnabled = False
-        znOMI.MinCommissionEnabled = False
-        znOMI.IncrementalCommissionEnabled = False
-        znOMI.CommissionStocks = 0.01
-        znOMI.CommissionTypeStocks = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
-        znOMI.CommissionReferenceStocks = enuCommissionReference.enuShareContract
-        znOMI.CommissionFunds = 0
-        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
-        znOMI.CommissionFutures = 2
-        znOMI.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
-        znOMI.CommissionReferenceFutures = enuCommissionReference.enuShareContract
-        znOMI.CommissionOptionsPerContract = 0.05
-        znOMI.CommissionOptionsPerTrade = 0
+        oCommissions = New VelnoMex.CCommissions
+        oCommissions.MaxCommissionEnabled = False
+        oCommissions.MinCommissionEnabled = False
+        oCommissions.IncrementalCommissionEnabled = False
+        oCommissions.CommissionStocks = 0.01
+        oCommissions.CommissionTypeStocks = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionReferenceStocks = enuCommissionReference.enuShareContract
+        oCommissions.CommissionFunds = 0
+        oCommissions.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionFutures = 2
+        oCommissions.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
+        oCommissions.CommissionOptionsPerContract = 0.05
+        oCommissions.CommissionOptionsPerTrade = 0
 
         ' Reset so the first PrivoTraAutoTrade call of the new session only records its date, and
         ' the new session's first bar is analysed also where the last session analysed that date.
@@ -94,7 +94,7 @@ Friend Partial Class CLabControl
         ' name.
         If sAccountName = vbNullString Then sAccountName = CAccountDatabase.LabModeAccountName
 
-        moPaperClient.AddAccount(sAccountName, sAccountName, mdStartBalance, znOMI, 0.5, True, dStartDate, "")
+        moPaperClient.AddAccount(sAccountName, sAccountName, mdStartBalance, oCommissions, 0.5, True, dStartDate, "")
         moPaperClient.TradePlanManager.StartLabSession()
 
         Dim oIni As VelnoMex.CIni = New VelnoMex.CIni( _
@@ -148,10 +148,10 @@ Friend Partial Class CLabControl
         Dim sCountry() As String = Nothing
         Dim sExchange() As String = Nothing
         Dim sSymbol() As String = Nothing
-        Dim znSymbols() As ZenveLor.TypeSymbolInfo = Nothing
-        Dim znMktOTHandler As ZenveLor.tSymbol() = Nothing
+        Dim atSymbols() As ZenveLor.TypeSymbolInfo = Nothing
+        Dim atSignalSymbols As ZenveLor.tSymbol() = Nothing
         Dim sKey As String
-        Dim znSymbolInfo As ZenveLor.TypeSymbolInfo
+        Dim tSymbolInfo As ZenveLor.TypeSymbolInfo
         Dim nSignalSymbols As Integer
         Dim nMaxBars As Integer
         Dim oAccount As IAccount
@@ -168,7 +168,7 @@ Friend Partial Class CLabControl
         Dim oOrder As ZenveLor.IOrder
         Dim oPos As ZenveLor.IPositionManager
         Dim oTPAnalyzeNotify As ZenveLor.INSAnalyzeNotify
-        Dim znSI As ZenveLor.TypeSymbolInfo
+        Dim tVoteSymbol As ZenveLor.TypeSymbolInfo
 
         If moPaperClient Is Nothing Then Exit Sub
         If moPaperClient.Connected = False Then Exit Sub
@@ -177,7 +177,7 @@ Friend Partial Class CLabControl
         ' exit (e.g. no trade plan manager) lets the same bar run again on the next call.
         If goGlobals.LabMarketDate = mdLastLabDate Then Exit Sub
 
-        ' Keyed by CollectionKey, this only filters duplicates. znSymbols holds the order votes
+        ' Keyed by CollectionKey, this only filters duplicates. atSymbols holds the order votes
         ' are sent in: order underlyers, then exercise-order underlyers, positions, active plans,
         ' fulcrums.
         Dim htSymbols As Collections.SortedList = New Collections.SortedList()
@@ -190,14 +190,14 @@ Friend Partial Class CLabControl
             GoTo AnalyzeSymbols
         End If
 
-        moOTUtility.GetCurrentSignalsAndPatterns(znMktOTHandler, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False)
+        moOTUtility.GetCurrentSignalsAndPatterns(atSignalSymbols, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False)
 
-        If znMktOTHandler Is Nothing = False Then nSignalSymbols = znMktOTHandler.Count - 1
+        If atSignalSymbols Is Nothing = False Then nSignalSymbols = atSignalSymbols.Count - 1
 
         For nA = 0 To nSignalSymbols - 1
             ' Every reference taken from the analyze server is handed back with FreeReference in
             ' the same iteration.
-            oAnalyze = VTProcess110.modMain.goAnalyzeServer.GetReference(znMktOTHandler(nA).sSymbol, znMktOTHandler(nA).sCountry, znMktOTHandler(nA).sExchange, znMktOTHandler(nA).nSymbolType, Nothing)
+            oAnalyze = VTProcess110.modMain.goAnalyzeServer.GetReference(atSignalSymbols(nA).sSymbol, atSignalSymbols(nA).sCountry, atSignalSymbols(nA).sExchange, atSignalSymbols(nA).nSymbolType, Nothing)
             If oAnalyze Is Nothing = False Then
                 oAnalyze.RunIndicatorColumns(True)
                 VTProcess110.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
@@ -220,24 +220,24 @@ AnalyzeSymbols:
 
                     If htSymbols.Contains(sKey) = False Then
                         ' add to the array
-                        znSymbolInfo = New ZenveLor.TypeSymbolInfo()
-                        znSymbolInfo.sName = oOrder.UnderlyerSymbol
-                        znSymbolInfo.sCountry = oOrder.UnderlyerCountry
-                        znSymbolInfo.sExchange = oOrder.UnderlyerExchange
-                        znSymbolInfo.nSymbolType = oOrder.UnderlyerSymbolType
+                        tSymbolInfo = New ZenveLor.TypeSymbolInfo()
+                        tSymbolInfo.sName = oOrder.UnderlyerSymbol
+                        tSymbolInfo.sCountry = oOrder.UnderlyerCountry
+                        tSymbolInfo.sExchange = oOrder.UnderlyerExchange
+                        tSymbolInfo.nSymbolType = oOrder.UnderlyerSymbolType
 
-                        htSymbols.Add(sKey, znSymbolInfo)
+                        htSymbols.Add(sKey, tSymbolInfo)
 
                         ' Grows the array by one slot per new symbol. ReDim takes the upper bound,
                         ' so a length of 3 becomes ReDim (3), giving 4 slots, and index 3 is
                         ' filled.
-                        If znSymbols Is Nothing Then
-                            ReDim Preserve znSymbols(0)
+                        If atSymbols Is Nothing Then
+                            ReDim Preserve atSymbols(0)
                         Else
-                            ReDim Preserve znSymbols(znSymbols.Length)
+                            ReDim Preserve atSymbols(atSymbols.Length)
                         End If
 
-                        znSymbols(znSymbols.Length - 1) = znSymbolInfo
+                        atSymbols(atSymbols.Length - 1) = tSymbolInfo
                     End If
             End Select
         Next
@@ -250,21 +250,21 @@ AnalyzeSymbols:
 
                 If htSymbols.Contains(sKey) = False Then
                     ' add to the array
-                    znSymbolInfo = New ZenveLor.TypeSymbolInfo()
-                    znSymbolInfo.sName = oOrder.UnderlyerSymbol
-                    znSymbolInfo.sCountry = oOrder.UnderlyerCountry
-                    znSymbolInfo.sExchange = oOrder.UnderlyerExchange
-                    znSymbolInfo.nSymbolType = oOrder.UnderlyerSymbolType
+                    tSymbolInfo = New ZenveLor.TypeSymbolInfo()
+                    tSymbolInfo.sName = oOrder.UnderlyerSymbol
+                    tSymbolInfo.sCountry = oOrder.UnderlyerCountry
+                    tSymbolInfo.sExchange = oOrder.UnderlyerExchange
+                    tSymbolInfo.nSymbolType = oOrder.UnderlyerSymbolType
 
-                    htSymbols.Add(sKey, znSymbolInfo)
+                    htSymbols.Add(sKey, tSymbolInfo)
 
-                    If znSymbols Is Nothing Then
-                        ReDim Preserve znSymbols(0)
+                    If atSymbols Is Nothing Then
+                        ReDim Preserve atSymbols(0)
                     Else
-                        ReDim Preserve znSymbols(znSymbols.Length)
+                        ReDim Preserve atSymbols(atSymbols.Length)
                     End If
 
-                    znSymbols(znSymbols.Length - 1) = znSymbolInfo
+                    atSymbols(atSymbols.Length - 1) = tSymbolInfo
                 End If
             End If
         Next
@@ -274,21 +274,21 @@ AnalyzeSymbols:
 
             If htSymbols.Contains(sKey) = False Then
                 ' add to the array
-                znSymbolInfo = New ZenveLor.TypeSymbolInfo()
-                znSymbolInfo.sName = oPos.Symbol
-                znSymbolInfo.sCountry = oPos.Country
-                znSymbolInfo.sExchange = oPos.Exchange
-                znSymbolInfo.nSymbolType = oPos.SymbolType
+                tSymbolInfo = New ZenveLor.TypeSymbolInfo()
+                tSymbolInfo.sName = oPos.Symbol
+                tSymbolInfo.sCountry = oPos.Country
+                tSymbolInfo.sExchange = oPos.Exchange
+                tSymbolInfo.nSymbolType = oPos.SymbolType
 
-                htSymbols.Add(sKey, znSymbolInfo)
+                htSymbols.Add(sKey, tSymbolInfo)
 
-                If znSymbols Is Nothing Then
-                    ReDim Preserve znSymbols(0)
+                If atSymbols Is Nothing Then
+                    ReDim Preserve atSymbols(0)
                 Else
-                    ReDim Preserve znSymbols(znSymbols.Length)
+                    ReDim Preserve atSymbols(atSymbols.Length)
                 End If
 
-                znSymbols(znSymbols.Length - 1) = znSymbolInfo
+                atSymbols(atSymbols.Length - 1) = tSymbolInfo
             End If
         Next
         ' all symbols involved in active tradeplans
@@ -302,21 +302,21 @@ AnalyzeSymbols:
 
                 If htSymbols.Contains(sKey) = False Then
                     ' add to the array
-                    znSymbolInfo = New ZenveLor.TypeSymbolInfo()
-                    znSymbolInfo.sName = sSymbol(nA)
-                    znSymbolInfo.sCountry = sCountry(nA)
-                    znSymbolInfo.sExchange = sExchange(nA)
-                    znSymbolInfo.nSymbolType = nSymbolTypes(nA)
+                    tSymbolInfo = New ZenveLor.TypeSymbolInfo()
+                    tSymbolInfo.sName = sSymbol(nA)
+                    tSymbolInfo.sCountry = sCountry(nA)
+                    tSymbolInfo.sExchange = sExchange(nA)
+                    tSymbolInfo.nSymbolType = nSymbolTypes(nA)
 
-                    htSymbols.Add(sKey, znSymbolInfo)
+                    htSymbols.Add(sKey, tSymbolInfo)
 
-                    If znSymbols Is Nothing Then
-                        ReDim Preserve znSymbols(0)
+                    If atSymbols Is Nothing Then
+                        ReDim Preserve atSymbols(0)
                     Else
-                        ReDim Preserve znSymbols(znSymbols.Length)
+                        ReDim Preserve atSymbols(atSymbols.Length)
                     End If
 
-                    znSymbols(znSymbols.Length - 1) = znSymbolInfo
+                    atSymbols(atSymbols.Length - 1) = tSymbolInfo
                 End If
             Next
         Next
@@ -327,21 +327,21 @@ AnalyzeSymbols:
 
             If htSymbols.Contains(sKey) = False Then
                 ' add to the array
-                znSymbolInfo = New ZenveLor.TypeSymbolInfo()
-                znSymbolInfo.sName = oFulcrum.Symbol
-                znSymbolInfo.sCountry = oFulcrum.Country
-                znSymbolInfo.sExchange = oFulcrum.Exchange
-                znSymbolInfo.nSymbolType = oFulcrum.SymbolType
+                tSymbolInfo = New ZenveLor.TypeSymbolInfo()
+                tSymbolInfo.sName = oFulcrum.Symbol
+                tSymbolInfo.sCountry = oFulcrum.Country
+                tSymbolInfo.sExchange = oFulcrum.Exchange
+                tSymbolInfo.nSymbolType = oFulcrum.SymbolType
 
-                htSymbols.Add(sKey, znSymbolInfo)
+                htSymbols.Add(sKey, tSymbolInfo)
 
-                If znSymbols Is Nothing Then
-                    ReDim Preserve znSymbols(0)
+                If atSymbols Is Nothing Then
+                    ReDim Preserve atSymbols(0)
                 Else
-                    ReDim Preserve znSymbols(znSymbols.Length)
+                    ReDim Preserve atSymbols(atSymbols.Length)
                 End If
 
-                znSymbols(znSymbols.Length - 1) = znSymbolInfo
+                atSymbols(atSymbols.Length - 1) = tSymbolInfo
             End If
 
         Next
@@ -353,17 +353,17 @@ AnalyzeSymbols:
         oTPAnalyzeNotify = Me.moPaperClient.TradePlanManager
         oFulAnalyzeNotify = Me.moPaperClient.TradePlanManager.FulcrumManager
 
-        If znSymbols Is Nothing = False Then
+        If atSymbols Is Nothing = False Then
             ' notify to vote above stops and double check we are above signals
-            For nA = 0 To znSymbols.Length - 1
-                znSI = znSymbols(nA)
+            For nA = 0 To atSymbols.Length - 1
+                tVoteSymbol = atSymbols(nA)
 
                 ' Each symbol is voted on by the client, then the trade plan manager, then the
                 ' fulcrum manager, with blank and zero signal fields.
-                oNSAnlayzeNotify.NotifyVote(znSI.sName, znSI.sCountry, znSI.sExchange, znSI.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
-                oTPAnalyzeNotify.NotifyVote(znSI.sName, znSI.sCountry, znSI.sExchange, znSI.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
-                oFulAnalyzeNotify.NotifyVote(znSI.sName, znSI.sCountry, znSI.sExchange, znSI.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
-                moOTUtility.RefreshChart(znSI.sName, znSI.sCountry, znSI.sExchange, znSI.nSymbolType)
+                oNSAnlayzeNotify.NotifyVote(tVoteSymbol.sName, tVoteSymbol.sCountry, tVoteSymbol.sExchange, tVoteSymbol.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
+                oTPAnalyzeNotify.NotifyVote(tVoteSymbol.sName, tVoteSymbol.sCountry, tVoteSymbol.sExchange, tVoteSymbol.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
+                oFulAnalyzeNotify.NotifyVote(tVoteSymbol.sName, tVoteSymbol.sCountry, tVoteSymbol.sExchange, tVoteSymbol.nSymbolType, nPeriodicity, nCompression, "", "", 0, 0, 0, 0, 0, 0, 0, 0)
+                moOTUtility.RefreshChart(tVoteSymbol.sName, tVoteSymbol.sCountry, tVoteSymbol.sExchange, tVoteSymbol.nSymbolType)
             Next
         End If
         ' check for alerts

@@ -840,7 +840,7 @@ Partial Public Class COTUtility
                If oSymbol Is Nothing Then Exit Sub
 
                If Not oSymbol Is Nothing Then
-                   oSymbol.SetLong("Pos", CInt(nValue))
+                   oSymbol.SetLong("Pos", nValue)
 
                    If mcolPositionFLValues.Contains(sKey) Then
                        mcolPositionFLValues.Item(sKey) = nValue
@@ -848,7 +848,7 @@ Partial Public Class COTUtility
                        mcolPositionFLValues.Add(sKey, nValue)
                    End If
 
-                   goWorld.SetPosition(oSymbol.Symbol, CInt(nValue))
+                   goWorld.SetPosition(oSymbol.Symbol, nValue)
                    oSymbol.Dispose()
 
                End If

@@ -602,7 +602,6 @@ Public Class CVTAlert
 
     Private Function CalcTrendlineLimit(ByVal dDate As Date) As Single
         Dim fdydx As Single
-        Dim fPriceLimit As Single
         Dim nTBO1 As Long
         Dim nTBO2 As Long
         Dim nCurrentTBO As Long
@@ -612,7 +611,7 @@ Public Class CVTAlert
         ' unchanged, as it is for every early exit below.
         If mnNumBands > 0 Then Return mfLastLimit
         If moRTData Is Nothing Then Return mfLastLimit
-        If mnPeriodicity = -100 Then Return mfLastLimit
+        If mnPeriodicity = enuPeriodicity.enuPeriodInvalid Then Return mfLastLimit
         If dDate = Date.MinValue Then Return mfLastLimit
 
         oTPC = moRTData.TradePeriodPC(mnPeriodicity, mnCompression)
@@ -628,8 +627,7 @@ Public Class CVTAlert
         fdydx = (mfPrice2 - mfPrice1) / (nTBO2 - nTBO1)
         ' Straight-line extension of the line by TBO. Example: TBO1 100 at 50.0 and TBO2 110 at
         ' 60.0 give a slope of 1.0, so current TBO 115 gives a limit of 65.0.
-        fPriceLimit = fdydx * (nCurrentTBO - nTBO1) + mfPrice1
-        Return fPriceLimit
+        Return fdydx * (nCurrentTBO - nTBO1) + mfPrice1
     End Function
 
 #End Region
@@ -857,7 +855,7 @@ Public Class CVTAlert
             sScriptPath = (VelnoMex.modAppUtils.AppPath + "\VBA\Alerts")
             ' Only CR LF pairs become spaces, so the script ends up on one line. sScript must not
             ' be Nothing.
-            sScript = sScript.Replace(Chr(13) + Chr(10), " ").Trim
+            sScript = sScript.Replace(vbCrLf, " ").Trim
             ' Text that does not start with "Return" (in any case) gets it added. Example: "Close
             ' > Open" becomes "Return Close > Open". Text that starts with a longer word such as
             ' "ReturnValue" counts as already prefixed.

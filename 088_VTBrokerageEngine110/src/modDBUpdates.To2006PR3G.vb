@@ -373,7 +373,7 @@ Partial Module modDBUpdates
         If oBin Is Nothing = False Then
             oTradePlan = New CTradePlan
             ' A template belongs to no account or symbol, so these fields are passed empty.
-            TradePlanFromBinary3G("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, CType(255, enuPeriodicity), 0, oOTUtility, oBin, oTradePlan)
+            TradePlanFromBinary3G("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodAll, 0, oOTUtility, oBin, oTradePlan)
             oBin.Close()
         End If
 

@@ -444,7 +444,7 @@ Partial Module modDBUpdates
     Private Function AccountFromBinary4C(oReader As BinaryReader, _
                                 ByRef nCommissionType As enuCalculationMethod, _
                                 ByRef dEntryCommission As Double, _
-                                ByRef dExioCommission As Double, _
+                                ByRef dExitCommission As Double, _
                                 ByRef dSlippage As Double) As IAccount
 
         Dim nTransactions As Integer
@@ -463,13 +463,13 @@ Partial Module modDBUpdates
         nCommissionType = oReader.ReadInt16()
         oAccount.DefaultAccount = oReader.ReadBoolean()
         dEntryCommission = oReader.ReadDouble()
-        dExioCommission = oReader.ReadDouble()
+        dExitCommission = oReader.ReadDouble()
         dSlippage = oReader.ReadDouble()
 
         ' Only one stock rate is kept: the mean of the stored entry and exit rates, taken as a
         ' percent, so 0.1 and 0.3 give 0.2. The other commission settings below are fixed defaults
         ' and are not read from the blob.
-        tCommissions.CommissionStocks = (dEntryCommission + dExioCommission) / 2
+        tCommissions.CommissionStocks = (dEntryCommission + dExitCommission) / 2
         tCommissions.CommissionReferenceStocks = enuCommissionReference.enuTrade
 
         tCommissions.IncrementalCommissionEnabled = False

@@ -514,7 +514,7 @@ Dim dSingle As Double
 		    oWriter.Write(oTradePlan.TradePlanBase)
             oWriter.Write(oTradePlan.Started)
 
-            oWriter.Write(CBool(True))
+            oWriter.Write(True)
 
             oWriter.Write(False)
 			' Needs at least one step, because the plan's start date is copied from the first

@@ -310,7 +310,7 @@ Partial Friend Module modDBUpdates
       oWriter.Write(.TradePlanBase)
       ' Placeholders keep the retired Boolean and Double slots, so readers of this layout stay
       ' aligned.
-      oWriter.Write(CBool(False))
+      oWriter.Write(False)
       oWriter.Write(.Started)
       oWriter.Write(.Completed)
       oWriter.Write(.StartDate.ToOADate)
@@ -361,7 +361,7 @@ Partial Friend Module modDBUpdates
     Dim oCondition As ITradeCondition
 
     oWriter.Write(CSng(0))
-    oWriter.Write(CBool(False))
+    oWriter.Write(False)
     oWriter.Write(oTradeStep.Started)
     oWriter.Write(oTradeStep.Completed)
     oWriter.Write(oTradeStep.StartDate.ToOADate)

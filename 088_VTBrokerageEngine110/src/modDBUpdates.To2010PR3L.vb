@@ -145,7 +145,7 @@ Partial Module modDBUpdates
                                 oTran.dPrice, _
                                 oTran.dCommission, _
                                 oTran.dFees, _
-                                oTran.dAmount) 'Quantity VT7812 12/15/09
+                                oTran.dAmount) 'Quantity 12/15/09
         Next nCount
 
         ' Option contract data is present only for option positions and always comes last. Reading
@@ -541,7 +541,7 @@ Partial Module modDBUpdates
         oTradePlan.TradePlanBase = oReader.ReadString
         ' This Boolean is read and dropped. The read must stay, or every later field shifts by one
         ' byte.
-        oReader.ReadBoolean() '6.8.09 VTD 222: Add to "Insert Plan into 10 Positions" functionality in T/P
+        oReader.ReadBoolean() '6.8.09: Add to "Insert Plan into 10 Positions" functionality in T/P
         oTradePlan.Started = oReader.ReadBoolean
         oTradePlan.Completed = oReader.ReadBoolean
         oTradePlan.StartDate = Date.FromOADate(oReader.ReadDouble)
@@ -660,7 +660,7 @@ Partial Module modDBUpdates
         Dim nOrder As Integer
         Dim sStopName As String
         Dim oOrder As ITradePlanOrder
-        Dim nParmenterIndex As Integer
+        Dim nParameterIndex As Integer
         Dim nNumParameters As Integer
         Dim nParameterNameLength As Integer
         Dim sParametername As String
@@ -718,17 +718,17 @@ Partial Module modDBUpdates
                 ' Otherwise the same bytes are read and discarded below.
                 If oTradeCondition.Stop Is Nothing = False AndAlso oTradeCondition.Stop.Compiled Then
 
-                    For nParmenterIndex = 0 To nNumParameters - 1
+                    For nParameterIndex = 0 To nNumParameters - 1
                         nParameterNameLength = oReader.ReadByte
                         sParametername = New String(oReader.ReadChars(nParameterNameLength))
                         fParameterValue = oReader.ReadSingle
                         ' A value is applied only when its saved name matches, ignoring case, the
                         ' stop's parameter at the same index. Parameters that were renamed or
                         ' reordered keep the stop's own values.
-                        If StrComp(sParametername, oTradeCondition.Stop.ParameterName(nParmenterIndex), CompareMethod.Text) = 0 Then
-                            oTradeCondition.Stop.ParameterValue(nParmenterIndex) = fParameterValue
+                        If StrComp(sParametername, oTradeCondition.Stop.ParameterName(nParameterIndex), CompareMethod.Text) = 0 Then
+                            oTradeCondition.Stop.ParameterValue(nParameterIndex) = fParameterValue
                         End If
-                    Next nParmenterIndex
+                    Next nParameterIndex
 
                     ' These three fields follow the parameters in both branches, so the byte count
                     ' matches either way.
@@ -749,12 +749,12 @@ Partial Module modDBUpdates
                         oTradeCondition.ConditionType = ZenveLor.ITradeCondition.enuConditionType.enuUndefined
                     End If
                     'read the throw away parameters
-                    For nParmenterIndex = 0 To nNumParameters - 1
+                    For nParameterIndex = 0 To nNumParameters - 1
                         ' These reads keep the stream aligned even though the values are dropped.
                         nParameterNameLength = oReader.ReadByte
                         oReader.ReadChars(nParameterNameLength)
                         oReader.ReadSingle()
-                    Next nParmenterIndex
+                    Next nParameterIndex
                     oReader.ReadInt32() 'EntryCalcOp
                     oReader.ReadBoolean() 'UseClose
                     oReader.ReadInt16() 'Units

@@ -494,7 +494,7 @@ Partial Module modDBUpdates
 			End If
 
 			If (oParameterStops.ContainsKey(sTemp)) Then
-				'GH-843, only create stop if it exists
+				'Only create stop if it exists
 				oTradeCondition.Stop = oOTUtility.CreateStop(CStr(oParameterStops.Item(sTemp)))
 			End If
 
@@ -516,7 +516,7 @@ Partial Module modDBUpdates
 				oTradeCondition.Stop.Unit = oReader.ReadInt16
 				oTradeCondition.RefreshStopInfo()
 			Else
-				'GH-843, must get rid of the stop
+				'Must get rid of the stop
 				oTradeCondition.Stop = Nothing
 
 				' Without a stop, an exit-or-confirm condition keeps its orders and becomes a

@@ -411,7 +411,6 @@ Partial Friend Module modDBUpdates
             sStopName = New String(oReader.ReadChars(nStrLen))
             nParamCount = oReader.ReadInt32
 
-            'BC-7841
             If (StrComp(sStopName, "Break even stop", CompareMethod.Text) = 0) Then
                 sStopName = "Break Even Stop"
             End If
@@ -566,7 +565,6 @@ Partial Friend Module modDBUpdates
             End If
         End If
 
-        'BC-7891
         If StrComp(oOrder.OrderRoute, "Dalriza", CompareMethod.Text) = 0 Then
             oOrder.OrderRoute = "Default"
         End If
@@ -608,8 +606,8 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oOptionFinderSettings.VolumeMax)
         oWriter.Write(oOptionFinderSettings.BidAskSpreadMin)
         oWriter.Write(oOptionFinderSettings.BidAskSpreadMax)
-        oWriter.Write(oOptionFinderSettings.BidAskSpreadPercentMin)     'BC-7705
-        oWriter.Write(oOptionFinderSettings.BidAskSpreadPercentMax)     'BC-7705
+        oWriter.Write(oOptionFinderSettings.BidAskSpreadPercentMin)
+        oWriter.Write(oOptionFinderSettings.BidAskSpreadPercentMax)
         oWriter.Write(oOptionFinderSettings.IVMin)
         oWriter.Write(oOptionFinderSettings.IVMax)
         oWriter.Write(oOptionFinderSettings.RunAllPlans)
@@ -660,8 +658,8 @@ Partial Friend Module modDBUpdates
         oSettings.BidAskSpreadMax = oReader.ReadSingle
         ' The old layout has no spread-percent fields. They are set to the full Single range
         ' instead of being read, while the writer does write them.
-        oSettings.BidAskSpreadPercentMin = Single.MinValue                          'BC-7937
-        oSettings.BidAskSpreadPercentMax = Single.MaxValue                          'BC-7937
+        oSettings.BidAskSpreadPercentMin = Single.MinValue
+        oSettings.BidAskSpreadPercentMax = Single.MaxValue
         oSettings.IVMin = oReader.ReadSingle
         oSettings.IVMax = oReader.ReadSingle
         oSettings.RunAllPlans = oReader.ReadBoolean

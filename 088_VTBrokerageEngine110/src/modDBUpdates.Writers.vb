@@ -138,7 +138,7 @@ Partial Module modDBUpdates
     Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(CBool(False))
+        oWriter.Write(False)
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             OrderDetailsToBinary2007PR3A(oTradeCondition.Orders(0), oWriter)
         End If
@@ -161,7 +161,7 @@ Partial Module modDBUpdates
     Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(CBool(False))
+        oWriter.Write(False)
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             OrderDetailsToBinary2007PR3E(oTradeCondition.Orders.Item(0), oWriter)
         End If
@@ -183,7 +183,7 @@ Partial Module modDBUpdates
     Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(CBool(False))
+        oWriter.Write(False)
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             OrderDetailsToBinary2007PR3I(oTradeCondition.Orders.Item(0), oWriter)
         End If
@@ -207,7 +207,7 @@ Partial Module modDBUpdates
         With oTradeCondition
             oWriter.Write(CShort(.ConditionType))
             oWriter.Write(CShort(.VirtualType))
-            oWriter.Write(CBool(True))
+            oWriter.Write(True)
             If .ConditionType = ITradeCondition.enuConditionType.enuOrder Or .ConditionType = ITradeCondition.enuConditionType.enuBoth Then
                 OrderDetailsToBinary2007PR3K(.Orders(0), oWriter)
             End If
@@ -1189,7 +1189,7 @@ Partial Module modDBUpdates
     Private Sub TradePlanToBinary2010PR3I(ByRef oTradePlan As ITradePlan, ByVal oWriter As BinaryWriter)
         oWriter.Write(CShort(oTradePlan.TemplateTarget))
         oWriter.Write(If(oTradePlan.TradePlanBase, ""))
-        oWriter.Write(CBool(False))
+        oWriter.Write(False)
         oWriter.Write(CBool(oTradePlan.Started))
         oWriter.Write(CBool(oTradePlan.Completed))
         oWriter.Write(oTradePlan.StartDate.ToOADate)
@@ -1207,7 +1207,7 @@ Partial Module modDBUpdates
         oWriter.Write(CShort(oTradePlan.TemplateTarget))
         oWriter.Write(CShort(oTradePlan.OptionsClass))
         oWriter.Write(If(oTradePlan.TradePlanBase, ""))
-        oWriter.Write(CBool(False))
+        oWriter.Write(False)
         oWriter.Write(CBool(oTradePlan.Started))
         oWriter.Write(CBool(oTradePlan.Completed))
         oWriter.Write(oTradePlan.StartDate.ToOADate)
@@ -2074,7 +2074,7 @@ Partial Module modDBUpdates
         Dim nCount As Integer = tInfo.nNumParams
         If tInfo.asParamNames Is Nothing OrElse tInfo.afParamValues Is Nothing Then nCount = 0
         If nCount > 0 Then nCount = Math.Min(nCount, Math.Min(tInfo.asParamNames.Length, tInfo.afParamValues.Length))
-        oWriter.Write(CInt(nCount))
+        oWriter.Write(nCount)
         For nIndex As Integer = 0 To nCount - 1
             Dim sParam As String = If(tInfo.asParamNames(nIndex), "")
             If sParam.Length > 255 Then sParam = sParam.Substring(0, 255)
