@@ -222,9 +222,9 @@ Partial Public Class CChart
     Private dtLastBarDate As Date
     Private fShortestDistanceDW As Single
     ''' <summary>Set while the pattern examples window is being shown (ShowPatternExamples).</summary>
-    Private z As Boolean
+    Private mbShowingPatternExamples As Boolean
     ''' <summary>The running instance index of GetNextSubProgID.</summary>
-    Private u As Integer
+    Private mnSubProgIDIndex As Integer
     Private moGraphManager As IOTGraphManager
     Private mbDirtyGraphsLoaded As Boolean
     Private guLastError As TLastError

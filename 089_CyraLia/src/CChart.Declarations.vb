@@ -302,30 +302,30 @@ Public Partial Class CChart
     End Function
 
     Private Function IsPersistentGraph(nType As enuGraphType) As Boolean
-        IsPersistentGraph = nType = CType(8, enuGraphType) Or nType = CType(7, enuGraphType) Or _
-            nType = CType(2, enuGraphType) Or nType = CType(4, enuGraphType) Or _
-            nType = CType(3, enuGraphType) Or nType = CType(10, enuGraphType) Or _
-            nType = CType(5, enuGraphType) Or nType = CType(1, enuGraphType) Or _
-            nType = CType(mnFIBAREAWIDTHPX, enuGraphType) Or nType = CType(13, enuGraphType) Or _
-            nType = CType(16, enuGraphType) Or nType = CType(17, enuGraphType) Or _
-            nType = CType(18, enuGraphType) Or nType = CType(20, enuGraphType) Or _
-            nType = CType(22, enuGraphType) Or nType = CType(21, enuGraphType) Or _
-            nType = CType(25, enuGraphType) Or nType = CType(24, enuGraphType) Or _
-            nType = CType(26, enuGraphType) Or nType = CType(29, enuGraphType) Or _
-            nType = CType(28, enuGraphType) Or nType = CType(27, enuGraphType) Or _
-            nType = CType(31, enuGraphType) Or nType = CType(30, enuGraphType) Or _
-            nType = CType(19, enuGraphType) Or nType = CType(23, enuGraphType) Or _
-            nType = CType(33, enuGraphType) Or nType = CType(34, enuGraphType) Or _
-            nType = CType(32, enuGraphType) Or nType = CType(35, enuGraphType)
+        IsPersistentGraph = nType = enuGraphType.enuGraphTypeAlert Or nType = enuGraphType.enuGraphTypeEights Or _
+            nType = enuGraphType.enuGraphTypeLine Or nType = enuGraphType.enuGraphTypeRay Or _
+            nType = enuGraphType.enuGraphTypeSegment Or nType = enuGraphType.enuGraphTypeSignal Or _
+            nType = enuGraphType.enuGraphTypeSupport Or nType = enuGraphType.enuGraphTypeText Or _
+            nType = enuGraphType.enuGraphTypeFibonacciRetracement Or nType = enuGraphType.enuGraphTypeRewardRisk Or _
+            nType = enuGraphType.enuGraphTypeEquityCurve Or nType = enuGraphType.enuGraphTypeFulcrum Or _
+            nType = enuGraphType.enuGraphTypeStrategyFinderCurve Or nType = enuGraphType.enuGraphTypeRegressionChannel Or _
+            nType = enuGraphType.enuGraphTypeGannFan Or nType = enuGraphType.enuGraphTypeFibonacciArc Or _
+            nType = enuGraphType.enuGraphTypeFibonacciExt Or nType = enuGraphType.enuGraphTypeCycleLines Or _
+            nType = enuGraphType.enuGraphTypeRectangle Or nType = enuGraphType.enuGraphTypeParallelLines Or _
+            nType = enuGraphType.enuGraphTypeArc Or nType = enuGraphType.enuGraphTypeEllipse Or _
+            nType = enuGraphType.enuGraphTypeVLine Or nType = enuGraphType.enuGraphTypeArrow Or _
+            nType = enuGraphType.enuGraphTypePitchfork Or nType = enuGraphType.enuGraphTypeTironeLevels Or _
+            nType = enuGraphType.enuGraphTypeInsideRange Or nType = enuGraphType.enuGraphTypeOutsideRange Or _
+            nType = enuGraphType.enuGraphTypeTarget Or nType = enuGraphType.enuGraphTypeSineWave
     End Function
 
     ''' <summary>
     ''' Each type listed here also appears in IsPersistentGraph.
     ''' </summary>
     Private Function IsAlertType(nType As enuGraphType) As Boolean
-        IsAlertType = nType = CType(2, enuGraphType) Or nType = CType(4, enuGraphType) Or _
-            nType = CType(5, enuGraphType) Or nType = CType(7, enuGraphType) Or _
-            nType = CType(8, enuGraphType)
+        IsAlertType = nType = enuGraphType.enuGraphTypeLine Or nType = enuGraphType.enuGraphTypeRay Or _
+            nType = enuGraphType.enuGraphTypeSupport Or nType = enuGraphType.enuGraphTypeEights Or _
+            nType = enuGraphType.enuGraphTypeAlert
     End Function
 
 
@@ -372,7 +372,7 @@ Public Partial Class CChart
                 If bCreateCustom Then
                     moTemplate = moTemplate.Clone()
                     moTemplate.SaveScripts(moTemplate.Name)
-                    CIDE.GetInstance().Compile(CType(14, enuVBACompileProject), "Custom", False, False, False, False, Now, sCompileErrors)
+                    CIDE.GetInstance().Compile(enuVBACompileProject.enuCompileColorCharts, "Custom", False, False, False, False, Now, sCompileErrors)
                     moTemplate.SetToCustom()
                 End If
             End If
@@ -450,8 +450,8 @@ Public Partial Class CChart
 
         ' In mode 3, lock type 0 uses the game wording. Outside mode 3, only lock type 5 shows the
         ' actual symbol.
-        If goGlobals.Mode = CType(3, enuMode) Then
-            If mnLockType = CType(0, enuLockType) Then
+        If goGlobals.Mode = enuMode.GAME_MODE Then
+            If mnLockType = enuLockType.enuLockSymbolCurrent Then
                 sText = TIIf(bShortButtons, TL("G Sym"), TL("Game Symbol"))
             Else
                 sText = TIIf(bShortButtons, TL("Sym"), TL("Symbol"))
@@ -608,11 +608,11 @@ Public Partial Class CChart
 
         For Each oPlot As IOTSystemPlotEx In mcolPlots
             Dim bQuickIndicator As Boolean
-            If oPlot.Selected And Not (oPlot.PlotType = CType(5, enuPlotType)) And _
-               Not (oPlot.PlotType = CType(4, enuPlotType)) And Not (oPlot.PlotType = CType(6, enuPlotType)) Then
+            If oPlot.Selected And Not (oPlot.PlotType = enuPlotType.enuPlotTypePatterns) And _
+               Not (oPlot.PlotType = enuPlotType.enuPlotTypeStops) And Not (oPlot.PlotType = enuPlotType.enuPlotTypeTradePlans) Then
                 bDeleted = True
                 ' A plot outside zone 1 first has all graphs in its area removed.
-                If oPlot.PlotArea <> CType(1, enuPCDChartZone) Then
+                If oPlot.PlotArea <> enuPCDChartZone.enuChartZonePricePlot Then
                     DeleteAllGraphsInArea(oPlot.PlotArea)
                 End If
 

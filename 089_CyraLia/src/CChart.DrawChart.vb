@@ -474,7 +474,7 @@ Partial Public Class CChart
 		If matPlotInfo(nArea).colPlottable Is Nothing Then Exit Sub
 
 		' Get the screen coordinates of the graph's area
-		tVisScale = matScales(CType(nArea, enuChartArea)).tDevScale
+		tVisScale = matScales(nArea).tDevScale
 		MakeScreenScale(tVisScale)
 
 		' Draw labels into the plot area

@@ -501,7 +501,6 @@ Partial Public Class CChart
 
         nChartZone = enuPCDChartZone.enuChartZonePricePlot
 
-        'TTP 2861
         If goGlobals.Mode = enuMode.GAME_MODE OrElse
                 goGlobals.Mode = enuMode.SIMULATION_MODE Then
             ' Game and practice modes show bars only up to the current game time, so the record
@@ -810,7 +809,7 @@ ExitProc:
             Else
                 sSymbolName = goGlobals.DisplaySymbol(If(moRTData Is Nothing, moDP.Symbol, moRTData.Symbol))
             End If
-            ' MM-119 - charts should use same symbol/name logic in title as the watchlist
+            ' Charts should use same symbol/name logic in title as the watchlist
             ' (moRTData.Name instead of moDP.Name)
             If Not moRTData Is Nothing Then
                 'Follow the server name convention for game boards
@@ -830,7 +829,7 @@ ExitProc:
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEL)
-            'TTP 5550: put in MM Exception Filter
+            'Put in MM Exception Filter
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEL, False)
         End Try

@@ -383,9 +383,9 @@ Partial Public Class CChart
 
             'Initialize the colors
             ReDim objColors(2)
-            objColors(0) = System.Drawing.Color.FromArgb(CType(nLowColor, Integer))
-            objColors(1) = System.Drawing.Color.FromArgb(CType(nMiddleColor, Integer))
-            objColors(2) = System.Drawing.Color.FromArgb(CType(nHighColor, Integer))
+            objColors(0) = System.Drawing.Color.FromArgb(nLowColor)
+            objColors(1) = System.Drawing.Color.FromArgb(nMiddleColor)
+            objColors(2) = System.Drawing.Color.FromArgb(nHighColor)
 
             ' Device corners are converted to user units. lLeft and lRight become bar positions,
             ' and lBottom becomes the price at the far vertical edge, which caps the upper bound

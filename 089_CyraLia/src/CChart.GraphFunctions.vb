@@ -580,7 +580,7 @@ Partial Public Class CChart
 		If bPixelAdjustHeight And (fY = fHeight) Then
 			fY = fY - 0.5! : fHeight = fHeight + 0.5!
 		End If
-           tempType = CType(nFlags, enuLineFlags)
+           tempType = nFlags
            moPicture.Line(tempType, fX, fY, fWidth, fHeight, lColor)
 	End Sub
 

@@ -407,7 +407,6 @@ continue_for:
         'Restore selected state
         oSystemPlot.Selected = bSelected
 
-        '>>>> Phase 2 PCD
         PanesResort()
 
         'Adjust Plot Sizes of all plots in left overs.
@@ -447,7 +446,6 @@ continue_for:
     ' PlotPlotObject
     '-----------------------------------------------------------
 
-    '>>>> Phase 2 PCD
     Private Sub PlotPlotObject(ByVal oSystemPlot As IOTSystemPlotEx)
 
         Dim fY() As Single
@@ -828,15 +826,15 @@ continue_for:
 
         'Get the next subprogid for the entity
         If (bInitialize) Then
-            ' u keeps its value between calls; only bInitialize resets it.
-            u = 0
+            ' mnSubProgIDIndex keeps its value between calls; only bInitialize resets it.
+            mnSubProgIDIndex = 0
         Else
-            u = u + 1
+            mnSubProgIDIndex = mnSubProgIDIndex + 1
         End If
 
 
-        If (u < oUnique.Count And u >= 0) Then
-            GetNextSubProgID = oUnique(u)
+        If (mnSubProgIDIndex < oUnique.Count And mnSubProgIDIndex >= 0) Then
+            GetNextSubProgID = oUnique(mnSubProgIDIndex)
         Else
             GetNextSubProgID = -1
         End If

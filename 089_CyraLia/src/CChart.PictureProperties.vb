@@ -320,7 +320,7 @@ Partial Public Class CChart
                 nArea = enuChartArea.enuChartAreaFullPlot
             Case ZenveLor.enuPCDChartZone.enuChartZonePlotScale1 To ZenveLor.enuPCDChartZone.enuChartZonePlotScale16
                 nArea = enuChartArea.enuChartAreaFullPlotScale
-            Case CType(-1, ZenveLor.enuPCDChartZone)
+            Case ZenveLor.enuPCDChartZone.enuChartZoneNone
                 nArea = enuChartArea.enuChartAreaZMin
             Case ZenveLor.enuPCDChartZone.enuChartZoneStops
                 ' Err.Raise stops the call here, so the Stops zone never returns a scale.
@@ -352,7 +352,7 @@ Partial Public Class CChart
         Dim nPlot As enuChartArea
         Dim nPlotNum As ZenveLor.enuPCDChartZone
 
-        nPlotNum = CType(-1, ZenveLor.enuPCDChartZone)
+        nPlotNum = ZenveLor.enuPCDChartZone.enuChartZoneNone
 
         'Loop through all of the possible plot areas to find one that is available
         For nPlot = enuChartArea.enuChartAreaPlot1 To enuChartArea.enuChartAreaPlot16
@@ -366,7 +366,7 @@ Partial Public Class CChart
         Next
 
         'All of the individual plot locations are in use, make sure that the last one is available
-        If nPlotNum = -1 Then
+        If nPlotNum = ZenveLor.enuPCDChartZone.enuChartZoneNone Then
             ' When every area is taken, further plots share FullPlot16 and its count keeps rising.
             ' Each call should be matched by one ReleasePlotArea.
             nPlotNum = ZenveLor.enuPCDChartZone.enuChartZonePlot16
@@ -444,10 +444,10 @@ Partial Public Class CChart
 
     Private Property LineStyle() As ZenveLor.enuLineStyle Implements ZenveLor.IOTPicture.LineStyle
         Get
-            LineStyle = CType(mnLineStyle, ZenveLor.enuLineStyle)
+            LineStyle = mnLineStyle
         End Get
         Set(ByVal Value As ZenveLor.enuLineStyle)
-            mnLineStyle = CType(Value, ZenveLor.enuLineStyle)
+            mnLineStyle = Value
         End Set
     End Property
 

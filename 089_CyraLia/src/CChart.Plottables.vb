@@ -201,9 +201,9 @@ Partial Public Class CChart
             If Not (goGlobals.Mode = enuMode.enuModeAnalysis) And Not (goGlobals.Mode = enuMode.enuModeTest) Then Exit Sub
             ' Returns at once while this flag is set. The Finally below clears it even when the
             ' form throws.
-            If z Then Exit Sub
+            If mbShowingPatternExamples Then Exit Sub
             Try
-                z = True
+                mbShowingPatternExamples = True
                 If mfrmPatternExamples Is Nothing Then
                     mfrmPatternExamples = New frmPatternExamples
                     mfrmPatternExamples.Initialize(mtSymbolInfo.sSymbol, mtSymbolInfo.sCountry, mtSymbolInfo.sExchange, mtSymbolInfo.nSymbolType, mnPeriodicity, mnCompression, mlNumRec, moTemplate, oActivePattern)
@@ -217,7 +217,7 @@ Partial Public Class CChart
                     mfrmPatternExamples.ShowCurrentExample(0)
                 End If
             Finally
-                z = False
+                mbShowingPatternExamples = False
             End Try
         End If
     End Sub

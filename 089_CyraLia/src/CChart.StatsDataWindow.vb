@@ -274,7 +274,6 @@ Partial Public Class CChart
             ' minimum width of the date column.
             fWidthPeriod = moPicture.TextWidth(CUtility.FormatDate(#11/12/2002 12:45:59 AM#, lBasePeriodicity, iBaseCompression))
 
-            ' Jira 1119
             If UBound(adDate) > 0 Then
                 fWidthValue = moPicture.TextWidth(CUtility.FormatDate(adDate(lRec), lBasePeriodicity, iBaseCompression))
             Else
@@ -539,14 +538,12 @@ Partial Public Class CChart
             fVisibleAreaWidth, Abs(fVisibleAreaHeight), _
             mlColorDataValuesText, moFont, DT_LEFT)
 
-        ' Jira 1096
         If lRec >= 0 And lRec < moDP.NumRec Then
             ' fATR stays 0 when lRec falls outside the record count, and the ATR row then shows
             ' zero.
             fATR = moDP.ATR(lRec)
         End If
 
-        ' Jira 676
         If moDP IsNot Nothing AndAlso CPeriod.IsCalculated(mnPeriodicity) Then
             lBasePeriodicity = moDP.Period.BasePeriodicity
             iBaseCompression = moDP.Period.BaseCompression

@@ -65,7 +65,7 @@ Partial Public Class CChart
             If (nIdxEnd - nIdxStart + 1) < 2 Then Exit Sub
 
             nTestLabel = 1
-            'temp change for SC-863
+            'temp change
             fDrawTop = matScales(mlDrawScale).tUserScale.fOriginY + matScales(mlDrawScale).tUserScale.fHeight
             nTestLabel = 11
             fDrawBottom = matScales(mlDrawScale).tUserScale.fOriginY
@@ -92,7 +92,6 @@ Partial Public Class CChart
                 Else
                     ConvertCoordinates(mlDrawScale, True, afX(nCrtIdx), afY(nCrtIdx), fX(i), fY(i))
                 End If
-                'SC-233
                 If mnLineWidth > 1 Then
                     'snap to cell top
                     fY(i) = System.Math.Round(fY(i))
@@ -199,7 +198,7 @@ Partial Public Class CChart
             If nIdxStart = -1 OrElse nIdxEnd = -1 Then Exit Sub
             If (nIdxEnd - nIdxStart + 1) < 2 Then Exit Sub
 
-            'temp change for SC-863 
+            'temp change 
             fDrawTop = matScales(mlDrawScale).tUserScale.fOriginY + matScales(mlDrawScale).tUserScale.fHeight
             fDrawBottom = matScales(mlDrawScale).tUserScale.fOriginY
 

@@ -182,9 +182,7 @@ Partial Public Class CChart
   End Sub
 
   Private Function IOTGraphNotify_GraphData() As Byte() Implements IOTGraphNotify.GraphData
-    Dim abytGraphData() As Byte = Nothing
-    abytGraphData = GetGOsBBlob(False)
-    Return abytGraphData
+    Return GetGOsBBlob(False)
   End Function
 
   Private Property IOTGraphNotify_Tag() As Integer Implements IOTGraphNotify.Tag

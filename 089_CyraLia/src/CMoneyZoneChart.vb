@@ -181,7 +181,7 @@ Friend Class CMoneyZoneChart
 
     Private ReadOnly Property IOTGraph_Type() As enuGraphType Implements IOTGraph.Type
         Get
-            IOTGraph_Type = CType(15, enuGraphType)
+            IOTGraph_Type = enuGraphType.enuGraphTypeChart
         End Get
     End Property
 
@@ -1508,7 +1508,6 @@ Friend Class CMoneyZoneChart
         Dim fDevY As Single
         Dim fUserX As Single
         Dim fCalcDefaultWidth As Single
-        Dim fBarWidth As Single 'this is the barsRec width
 
         ConvertCoordinates(enuChartArea.enuChartAreaBars0 + nPlotID, True, 0, 0, fDevX, fDevY)
 
@@ -1538,9 +1537,7 @@ Friend Class CMoneyZoneChart
         'always the larger one...
         If fCalcDefaultWidth > fMaxAllowedWidth Then fMaxAllowedWidth = fCalcDefaultWidth
         'Now, adjust the width
-        fBarWidth = fMaxAllowedWidth / 2
-
-        Return fBarWidth
+        Return fMaxAllowedWidth / 2
     End Function
 
 

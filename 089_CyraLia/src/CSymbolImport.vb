@@ -43,7 +43,7 @@ Public Class CSymbolImport
             sFilter = "OmniTrader Profiles (*.otp;*.mdb)|*.otp;*.mdb|VelmeVik Maps (*.vtp)|*.vtp"
             ' The types 0 to entCSV add their filters after the two profile entries, in enum
             ' order.
-            For nImportType = 0 To enuImportType.enuImportTypeText
+            For nImportType = enuImportType.enuImportTypeExcel To enuImportType.enuImportTypeText
                 sFilter = sFilter & "|" & FileFilterInfo(nImportType)
             Next
             dlg.Filter = sFilter
@@ -531,7 +531,7 @@ Public Class CSymbolImport
             'Get a sense of how many records are there
             ' QA would like more information while processing
             '  symbol list for an export/import; this was implemented
-            ' for QATS 3177, "Proces Records, x of y records"
+            ' as "Proces Records, x of y records"
             goProcess.ProcessPercent = 0
             Dim clsSymbol As New VTProcess110.CSymbol
             If Not (rsTable.BOF And rsTable.EOF) Then rsTable.MoveFirst()

@@ -408,39 +408,39 @@ Public Class CTesting
             Dim oFrm As ZenveLor.frmBase
 
             oFrm = New frmCDKeys
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmConfirmReplace
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmDataPeriodsAdd
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmImportSettings
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmManageTemplates
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmPlottableSettings
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmTimeframes
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmStrategyNew
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
             oFrm = New frmToDoList
-            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, CType(oFrm, frmBase))
+            TestTranslation(bErrorOnFailure, lNumTests, lNumFailed, oFrm)
             oFrm.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)

@@ -33,44 +33,44 @@ Public Class frmAddIndicatorColumn
                 sLibrary = sLibrary.Substring(nDot + 1, sLibrary.Length - nDot - 1)
             End If
             Dim sIndName As String = Me.cmbLibrary.SelectedItem.ToString
-            Dim osos As ZenveLor.CPlottableBase
+            Dim oIndicator As ZenveLor.CPlottableBase
             Dim bLowerArray As Boolean = False
             ' An exact name is tried first. Otherwise the " Upper"/" Lower" suffix that
             ' InitializeControls appends is cut off. Only the Lower entry sets bLowerArray. If
-            ' nothing matches, osos stays Nothing and the next lines throw into the handler.
+            ' nothing matches, oIndicator stays Nothing and the next lines throw into the handler.
             If VTVotingEngine110.gcolAllIndicatorObjects.ContainsKey(sIndName) Then
-                osos = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName)
+                oIndicator = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName)
             ElseIf sIndName.IndexOf(" Upper") > 0 AndAlso VTVotingEngine110.gcolAllIndicatorObjects.ContainsKey(sIndName.Substring(0, sIndName.IndexOf(" Upper"))) Then
-                osos = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName.Substring(0, sIndName.IndexOf(" Upper")))
+                oIndicator = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName.Substring(0, sIndName.IndexOf(" Upper")))
             ElseIf sIndName.IndexOf(" Lower") > 0 AndAlso VTVotingEngine110.gcolAllIndicatorObjects.ContainsKey(sIndName.Substring(0, sIndName.IndexOf(" Lower"))) Then
-                osos = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName.Substring(0, sIndName.IndexOf(" Lower")))
+                oIndicator = VTVotingEngine110.gcolAllIndicatorObjects.Item(sIndName.Substring(0, sIndName.IndexOf(" Lower")))
                 bLowerArray = True
             End If
-            sDescription = CStr(osos.Description)
-            If sDescription = "" Then sDescription = osos.ShortNameParam
-            If sDescription = "" Then sDescription = osos.Name
+            sDescription = CStr(oIndicator.Description)
+            If sDescription = "" Then sDescription = oIndicator.ShortNameParam
+            If sDescription = "" Then sDescription = oIndicator.Name
             If sDescription = "" Then sDescription = "N/A"
 
             ' Arrays are sized NumParameters-1, so an indicator with zero parameters gets empty
             ' arrays and the loop is skipped.
-            Dim sParamNames(osos.NumParameters - 1) As String
-            Dim ptParamTypes(osos.NumParameters - 1) As ZenveLor.enuParamType
-            Dim snParamValues(osos.NumParameters - 1) As Single
-            Dim sParamStr(osos.NumParameters - 1) As String
-            For n As Integer = 0 To osos.NumParameters - 1
-                sParamNames(n) = CStr(osos.ParameterName(n))
-                ptParamTypes(n) = osos.ParameterType(n)
+            Dim sParamNames(oIndicator.NumParameters - 1) As String
+            Dim ptParamTypes(oIndicator.NumParameters - 1) As ZenveLor.enuParamType
+            Dim snParamValues(oIndicator.NumParameters - 1) As Single
+            Dim sParamStr(oIndicator.NumParameters - 1) As String
+            For n As Integer = 0 To oIndicator.NumParameters - 1
+                sParamNames(n) = CStr(oIndicator.ParameterName(n))
+                ptParamTypes(n) = oIndicator.ParameterType(n)
                 ' Each index fills either sParamStr or snParamValues. The other array keeps its
                 ' default at that index, so all four arrays stay aligned by index.
                 If ptParamTypes(n) = ZenveLor.enuParamType.enuParamTypeString Then
-                    sParamStr(n) = CStr(osos.ParameterValueString(n))
+                    sParamStr(n) = CStr(oIndicator.ParameterValueString(n))
                 Else
-                    snParamValues(n) = CSng(osos.ParameterValue(n))
+                    snParamValues(n) = CSng(oIndicator.ParameterValue(n))
                 End If
             Next n
 
-            sSettings = VelnoMex.CProfile.BuildIndicatorColumnSettings(True, sLibrary, "", osos.Symbol, _
-                            osos.NumParameters, sParamNames, ptParamTypes, snParamValues, sParamStr, bLowerArray)
+            sSettings = VelnoMex.CProfile.BuildIndicatorColumnSettings(True, sLibrary, "", oIndicator.Symbol, _
+                            oIndicator.NumParameters, sParamNames, ptParamTypes, snParamValues, sParamStr, bLowerArray)
             Me.Dispose()
             GetNewIndicatorInfo = True
 
@@ -93,9 +93,9 @@ Public Class frmAddIndicatorColumn
             Dim n As Integer
             For n = 0 To VTVotingEngine110.gcolAllIndicators.Count - 1
                 Dim sClassName As String = VTVotingEngine110.gcolAllIndicators.GetByIndex(n).ToString
-                Dim syxStudy As ZenveLor.CIndicatorBase = VTVotingEngine110.CVotingEngineLib.CreateIndicatorObject(sClassName)
+                Dim oIndicator As ZenveLor.CIndicatorBase = VTVotingEngine110.CVotingEngineLib.CreateIndicatorObject(sClassName)
                 Dim sFullName As String = CStr(VTVotingEngine110.gcolAllIndicators.GetKey(n))
-                If syxStudy.SeparateArrays Then
+                If oIndicator.SeparateArrays Then
                     Me.cmbLibrary.Items.Add(New VelnoMex.modAppUtils.ListItem(sClassName, sFullName & " Upper"))
                     Me.cmbLibrary.Items.Add(New VelnoMex.modAppUtils.ListItem(sClassName, sFullName & " Lower"))
                 Else

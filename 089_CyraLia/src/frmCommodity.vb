@@ -221,7 +221,7 @@ Public Class frmCommodity
         tCommodity.tSymbol.sExchange = cmbExchange.Text
         ' The combo shows country names, but the stored value is the ISO code. InitForm
         ' converts it back through SelectCountry.
-        tCommodity.tSymbol.sCountry = ConvertCountryToISOCountryCode(CStr(cmbCountry.Text))
+        tCommodity.tSymbol.sCountry = ConvertCountryToISOCountryCode(cmbCountry.Text)
         tCommodity.nContractSize = System.Int32.Parse(txtContractSize.Text)
         tCommodity.dTickSize = System.Double.Parse(txtTickSize.Text)
         tCommodity.fMargin = System.Double.Parse(txtMargin.Text)

@@ -194,7 +194,7 @@ Public Class frmDataSettings
             If cmbBatchSymbolTypes.SelectedIndex >= 0 Then
                 nBatchSymType = GetSymbolType(cmbBatchSymbolTypes.SelectedIndex)
             Else
-                nBatchSymType = -1
+                nBatchSymType = enuSymbolType.enuSymbolTypeInvalid
             End If
 
             sServID = CDataSettings.GetServiceId(cmbDataServices.Text)

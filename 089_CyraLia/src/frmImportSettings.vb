@@ -330,8 +330,7 @@ Public Class frmImportSettings
     Private Function ImportStrategies(ByVal sPriorProductPath As String) As Boolean
 
         mbStrategies = True
-        Dim bReturn As Boolean = CopyFiles(sPriorProductPath & "\Strategies", modAppUtils.AppPath & "\Strategies", ".ots", "", TL("Confirm Strategy Replace"), TL("The strategy '%1' already exists."), TL("Would you like to overwrite the existing strategy?"))
-        Return bReturn
+        Return CopyFiles(sPriorProductPath & "\Strategies", modAppUtils.AppPath & "\Strategies", ".ots", "", TL("Confirm Strategy Replace"), TL("The strategy '%1' already exists."), TL("Would you like to overwrite the existing strategy?"))
     End Function
 
     Private Function ImportChartNotes(ByVal sPriorProductPath As String) As Boolean

@@ -708,7 +708,7 @@ Friend Class frmPatternExamples
         moChart.NumRec = mnNumBars
         ' SetupSymbol(Nothing) above has just cleared moSymbol, so SetChartRightDate takes its
         ' branch that assigns the date directly.
-        SetChartRightDate(CDate(dRightDate))
+        SetChartRightDate(dRightDate)
         moGDI.Render()
         If moSymbol Is Nothing Then
             SetupSymbol(oSymbol)
@@ -719,7 +719,7 @@ Friend Class frmPatternExamples
         moChart.LockSynchronizationVisible = False
 
         ' The pattern is plotted only after SetupSymbol has loaded the symbol's data.
-        moChart.PlotSpecificPattern(CDate(dStartDate), CDate(dBreakDate), msPatternID, sKey)
+        moChart.PlotSpecificPattern(dStartDate, dBreakDate, msPatternID, sKey)
         moChart.ApplyTemplate(True, True, CChartTemplate.enuTemplateUpdate.enuAll)
 
         goMouse.Done()
@@ -819,7 +819,7 @@ Friend Class frmPatternExamples
         If Len(moChart.Key) = 0 Then
             moChart.Initialize(oData, moDP, moAnalysis, tPureSymbol, tPureSymbol, mnPeriodicity, mnCompression)
             oGDI = moGDI
-            oGDI.AddGraph(moChart, CType(-1, enuPCDChartZone))
+            oGDI.AddGraph(moChart, enuPCDChartZone.enuChartZoneNone)
         Else
             oChart.Terminate()
             moChart.Initialize(Nothing, moDP, moAnalysis, tPureSymbol, tPureSymbol, mnPeriodicity, mnCompression)

@@ -91,10 +91,10 @@ Public Class frmPlottableSettings
 
             ' The buttons sit 4 pixels below the control. The form height adds the caption height
             ' and 4 more, so the buttons stay clear of the bottom edge.
-            Me.Height = (cmdOK.Top + cmdOK.Height + modAppUtils.GetCaptionHeight(FormBorderStyle) + 4) '#517
+            Me.Height = (cmdOK.Top + cmdOK.Height + modAppUtils.GetCaptionHeight(FormBorderStyle) + 4)
             ' The width is the control width plus a fixed frame border on each side plus 6.
             ' Example: 352 + 2 * 3 + 6 = 364.
-            Me.Width = ctlPlottableSettings.Width + 2 * SystemInformation.FixedFrameBorderSize.Width + 6  '#500
+            Me.Width = ctlPlottableSettings.Width + 2 * SystemInformation.FixedFrameBorderSize.Width + 6
 
             Me.Left = 5
             ' The form is centred vertically in the working area and pinned 5 pixels from the
@@ -170,8 +170,8 @@ Public Class frmPlottableSettings
                 cmdDefaultValues.Top = cmdOK.Top
                 cmdSaveSettings.Top = cmdOK.Top
 
-                Me.Height = (cmdOK.Top + cmdOK.Height + modAppUtils.GetCaptionHeight(FormBorderStyle) + 4) '#517
-                Me.Width = ctlPlottableSettings.Width + 2 * SystemInformation.FixedFrameBorderSize.Width + 6  '#500
+                Me.Height = (cmdOK.Top + cmdOK.Height + modAppUtils.GetCaptionHeight(FormBorderStyle) + 4)
+                Me.Width = ctlPlottableSettings.Width + 2 * SystemInformation.FixedFrameBorderSize.Width + 6
 
                 Me.Left = 5
                 Me.Top = SystemInformation.WorkingArea.Top + (SystemInformation.WorkingArea.Height - Me.Height) \ 2

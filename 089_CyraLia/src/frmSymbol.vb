@@ -482,7 +482,7 @@ Partial Public Class frmSymbol
            Dim nIndex As Short
 
            For nIndex = 0 To cmbExchange.Items.Count - 1
-               If StrComp(cmbExchange.SelectedValue, sExchange, 1) = 0 Then
+               If StrComp(cmbExchange.SelectedValue, sExchange, CompareMethod.Text) = 0 Then
                    cmbExchange.SelectedIndex = nIndex
                    Exit Sub
                End If
@@ -800,7 +800,7 @@ Partial Public Class frmSymbol
            'initialize country
            SelectCountry("US")
 
-           'DPC 8200-330: Set changed to "US" from DefaultCountry to not confuse non-US users. (2012/05/03)
+           'Set changed to "US" from DefaultCountry to not confuse non-US users. (2012/05/03)
            SelectExchange(goTradePeriodMgr.DefaultExchange)
 
            cmbBaseSymbol.Text = ""

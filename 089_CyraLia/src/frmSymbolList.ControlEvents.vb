@@ -249,9 +249,9 @@ Partial Public Class frmSymbolList
 			nKeyAscii = Asc(eventArgs.KeyChar)
 			nKeyAscii = Asc(UCase(Chr(nKeyAscii)))
 			
-			Dim nType As enuSymbolType = CType(-1, enuSymbolType)
+			Dim nType As enuSymbolType = enuSymbolType.enuSymbolTypeInvalid
 			' Enter on blank or whitespace-only text adds nothing.
-			If nKeyAscii = 13 And Len(Trim(txtAddSymbol.Text)) > 0 Then
+			If nKeyAscii = Keys.Enter And Len(Trim(txtAddSymbol.Text)) > 0 Then
 				AddSymbolToFL(nType)
 			End If
 			
@@ -285,7 +285,7 @@ Partial Public Class frmSymbolList
 		
 		Try
 			nKeyAscii = Asc(eventArgs.KeyChar)
-			If nKeyAscii = 13 And Len(Trim(txtAddGroup.Text)) > 0 Then
+			If nKeyAscii = Keys.Enter And Len(Trim(txtAddGroup.Text)) > 0 Then
 				AddGroup()
 			End If
 			

@@ -126,7 +126,7 @@ Partial Public Class frmSymbolList
         ' Check-only mode leaves tCommodity untouched. It reports whether the row exists and,
         ' unless nType is -1, whether its CommoditySubType equals nType.
         If bCheckOnly Then
-            If nType <> -1 Then
+            If nType <> enuSymbolType.enuSymbolTypeInvalid Then
                 If TIIf(rsTemp.RecordCount > 0, True, False) Then
                     If CInt(rsTemp.Fields("CommoditySubType").Value) <> nType Then
                         GetCommodityFromDB = False
@@ -229,7 +229,7 @@ Partial Public Class frmSymbolList
             End If
             sExchange = ""
             sCountry = ""
-            nType = -1
+            nType = enuSymbolType.enuSymbolTypeInvalid
             sSymName = ""
             sSymGroup = ""
 
@@ -250,7 +250,7 @@ Partial Public Class frmSymbolList
                             sExchange = goTradePeriodMgr.DefaultExchange
                         End If
                         ' A type of -1 or 0 from the lookup is treated as a stock.
-                        If nType = -1 Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
+                        If nType = enuSymbolType.enuSymbolTypeInvalid Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
                         tSymbol.sSymbol = sSymbol
                         tSymbol.sName = sSymName
                         tSymbol.sExchange = sExchange

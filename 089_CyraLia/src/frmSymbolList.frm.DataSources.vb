@@ -89,7 +89,7 @@ Partial Public Class frmSymbolList
         Dim sNativeInfo As String = String.Empty
 
         Try
-            GetListsForCountry(CStr(cmbCountry.Text))
+            GetListsForCountry(cmbCountry.Text)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
@@ -395,7 +395,7 @@ Partial Public Class frmSymbolList
 
             ' Types 5 and 12 allow edits but not Add All. GXTrader also blocks add and remove.
             Select Case mnDisplayType
-                Case CType(5, enuSymbolType), CType(12, enuSymbolType)
+                Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeForexBase
                     cmdAddAll.Enabled = False
                     EnableEditSourceList(True)
 
@@ -404,7 +404,7 @@ Partial Public Class frmSymbolList
                         cmdRemoveListSym.Enabled = False
                     End If
 
-                Case CType(1, enuSymbolType), CType(3, enuSymbolType), CType(6, enuSymbolType), CType(8, enuSymbolType), CType(11, enuSymbolType)
+                Case enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeForex
                     EnableEditSourceList(True)
             End Select
 
@@ -534,7 +534,7 @@ Partial Public Class frmSymbolList
                 lNumNVIndustries = oRs.RecordCount
                 oRs.Close()
                 sQuery = "SELECT * FROM [" & sTable & "] ORDER BY NVIndustry ASC, Symbol ASC, Exchange ASC"
-            ElseIf nSymbolType = CType(5, enuSymbolType) Then
+            ElseIf nSymbolType = enuSymbolType.enuSymbolTypeCommodity Then
                 ' CommoditySubType holds the numeric value of the type, so this filters on 5.
                 ' GXTrader lists also require Tag 'GX', both in the group count and in the row
                 ' query.
@@ -552,7 +552,7 @@ Partial Public Class frmSymbolList
                     sQuery = sQuery & " AND [Tag] = 'GX'"
                 End If
                 sQuery = sQuery & "  ORDER BY ComGroup ASC, Commodity ASC, Exchange ASC"
-            ElseIf nSymbolType = CType(12, enuSymbolType) Then
+            ElseIf nSymbolType = enuSymbolType.enuSymbolTypeForexBase Then
                 sQuery = "SELECT LEFT(Commodity,3) FROM [" & sTable & "] WHERE CommoditySubType = " & CInt(nSymbolType) & " GROUP BY LEFT(Commodity,3)"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
                 If Not oRs.EOF Then oRs.MoveLast()
@@ -562,7 +562,7 @@ Partial Public Class frmSymbolList
                 ' The group is the first three characters of the commodity, so "ABCD" goes under
                 ' "ABC". The ORDER BY uses the same expression so the groups stay together.
                 sQuery = "SELECT Commodity As Symbol, LEFT(Commodity,3) As NVIndustry, * FROM [" & sTable & "] WHERE CommoditySubType = " & CInt(nSymbolType) & "  ORDER BY LEFT(Commodity,3) ASC, Commodity ASC, Exchange ASC"
-            ElseIf nSymbolType = CType(11, enuSymbolType) OrElse nSymbolType = CType(6, enuSymbolType) Then
+            ElseIf nSymbolType = enuSymbolType.enuSymbolTypeForex OrElse nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
                 sQuery = "SELECT NVIndustry as NumGroups FROM [" & sTable & "] WHERE FutureSubType=" & CInt(nSymbolType) & "  group by NVIndustry"
                 oRs = oDB.OpenRecordset(sQuery, dao.RecordsetTypeEnum.dbOpenDynaset)
                 If Not oRs.EOF Then oRs.MoveLast()
@@ -605,7 +605,7 @@ Partial Public Class frmSymbolList
                 ' headings.
                 If lNumNVIndustries > 1 Or (lNumRecords < 1000 AndAlso lNumNVIndustries = 1 AndAlso CStr(oRs.Fields("NVIndustry").Value).Length > 0) Then
                     sNVIndustry = CStr(oRs.Fields("NVIndustry").Value)
-                ElseIf Me.mnDisplayType = CType(3, enuSymbolType) Then
+                ElseIf Me.mnDisplayType = enuSymbolType.enuSymbolTypeIndex Then
                     ' Type 3 symbols are grouped by their second character, so "XABC" goes under
                     ' "A".
                     sNVIndustry = Mid(CStr(oRs.Fields("Symbol").Value), 2, 1)

@@ -468,13 +468,13 @@ Partial Public Class frmSymbolList
 			
 			sCountry = ""
 			sExchange = ""
-			nType = -1
+			nType = enuSymbolType.enuSymbolTypeInvalid
 			' Missing details fall back to defaults: the default country, the default exchange for
 			' empty or "N/A", and stock for type -1 or 0.
 			If GetSymbolInfo(sItem, cmbList.Text, sCountry, sExchange, nType, sName, sBaseSymbol, nTradeSession) Then
 				If Len(sCountry) = 0 Then sCountry = goTradePeriodMgr.DefaultCountry
 				If (Len(sExchange) = 0) Or (StrComp(sExchange, "N/A", CompareMethod.Text) = 0) Then sExchange = goTradePeriodMgr.DefaultExchange
-				If nType = -1 Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
+				If nType = enuSymbolType.enuSymbolTypeInvalid Or nType = 0 Then nType = enuSymbolType.enuSymbolTypeStock
 				
 				'Now it is possible to have the same symbol in multiple groups.  As a result we want to also check the group when adding the symbol.
 				'Here we need to send the group
