@@ -978,7 +978,7 @@ HULLFAILED:
     End Function
 
     Private Function floatAbs(x As Single) As Single
-        floatAbs = VelnoMex.TIIf(x < 0, CSng(x * -1), CSng(x))
+        floatAbs = VelnoMex.TIIf(x < 0, CSng(x * -1), x)
 
     End Function
 

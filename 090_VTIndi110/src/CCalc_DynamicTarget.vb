@@ -183,7 +183,7 @@ Public NotInheritable Class CCalc_DynamicTarget
                     Case 1
                         ParameterValue = CSng(mnPivotCount)
                     Case 2
-                        ParameterValue = CSng(mfPivotSense)
+                        ParameterValue = mfPivotSense
                     Case 3
                         ' CSng(True) is -1 and CSng(False) is 0, so the booleans travel as -1 and
                         ' 0.
@@ -191,7 +191,7 @@ Public NotInheritable Class CCalc_DynamicTarget
                     Case 4
                         ParameterValue = CSng(mbShortTarget)
                     Case 5
-                        ParameterValue = CSng(mfTargetPercent)
+                        ParameterValue = mfTargetPercent
                     Case Else
                         ' Default for unknown parameters
                         Throw New ArgumentException("Invalid Parameter Index!")
@@ -210,14 +210,14 @@ Public NotInheritable Class CCalc_DynamicTarget
                 Case 1
                     mnPivotCount = CInt(fValue)
                 Case 2
-                    mfPivotSense = CSng(fValue)
+                    mfPivotSense = fValue
                 Case 3
                     ' CBool maps any nonzero value to True, so -1 and 1 both enable the option.
                     mbAllCycles = CBool(fValue)
                 Case 4
                     mbShortTarget = CBool(fValue)
                 Case 5
-                    mfTargetPercent = CSng(fValue)
+                    mfTargetPercent = fValue
                 Case Else
                     ' Should never get here but just in case
                     Throw New ArgumentException("Invalid Parameter Index!")

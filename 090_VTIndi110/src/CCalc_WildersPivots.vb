@@ -950,16 +950,16 @@ Public NotInheritable Class CCalc_WildersPivots
 
         Try
             '
-            Dim mpNewBB As CCalculationsBase = New CCalc_WildersPivots
+            Dim oClone As CCalculationsBase = New CCalc_WildersPivots
             '
-            mpNewBB.Term = mnTerm
+            oClone.Term = mnTerm
             ' Only Term and the three parameters are copied. The new instance has no results until
             ' its own Calculate runs.
-            mpNewBB.ParameterValue(0) = ParameterValue(0)
-            mpNewBB.ParameterValue(1) = ParameterValue(1)
-            mpNewBB.ParameterValue(2) = ParameterValue(2)
+            oClone.ParameterValue(0) = ParameterValue(0)
+            oClone.ParameterValue(1) = ParameterValue(1)
+            oClone.ParameterValue(2) = ParameterValue(2)
             '
-            Clone = mpNewBB
+            Clone = oClone
             '
         Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sSource)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

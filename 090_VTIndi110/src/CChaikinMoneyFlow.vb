@@ -62,7 +62,7 @@ Public NotInheritable Class CChaikinMoneyFlow
                 If oIndicators.indChaikinMoneyFlow(0, .NumRec, iPeriods, afPriceHigh, afPriceLow, afPriceClose, afVolume, afIndicatorArray) Then
                     ' The line starts at bar iPeriods rather than 0, so the first iPeriods bars
                     ' are not drawn.
-                    oPlot.PlotFullIndicator(CInt(iPeriods), .NumRec - 1, afIndicatorArray, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0), afIndicatorArray, afIndicatorArray)
+                    oPlot.PlotFullIndicator(iPeriods, .NumRec - 1, afIndicatorArray, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0), afIndicatorArray, afIndicatorArray)
                     oPlot.PlotFullScaleAuto(afIndicatorArray, afIndicatorArray)
                 End If
             End With

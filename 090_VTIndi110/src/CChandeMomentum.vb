@@ -59,7 +59,7 @@ Public Class CChandeMomentum
                 If oIndicators.indChandeMomentumOscillator(0, .NumRec - 1, iPeriods, afPriceClose, afIndicatorArray) Then
                     ' Drawing starts at bar iPeriods rather than 0, so the first iPeriods bars are
                     ' not drawn.
-                    oPlot.PlotFullIndicator(CInt(iPeriods), .NumRec - 1, afIndicatorArray, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0), afIndicatorArray, afIndicatorArray)
+                    oPlot.PlotFullIndicator(iPeriods, .NumRec - 1, afIndicatorArray, manLineColor(0), Me.LineStyle(0), Me.LineWidth(0), afIndicatorArray, afIndicatorArray)
                     oPlot.PlotFullScaleAuto(afIndicatorArray, afIndicatorArray)
                 End If
             End With

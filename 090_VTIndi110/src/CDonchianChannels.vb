@@ -83,7 +83,6 @@ Public NotInheritable Class CDonchianChannels
     Public Overrides Function GetEntryFilterData(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByRef afLongIndicator() As Single, ByRef afShortIndicator() As Single, ByRef bSeperateArrays As Boolean) As Boolean
         Const sPROCEDURE As String = "CDonchianChannels.GetEntryFilterData"
         Dim sNativeStackInfo As String = [String].Empty
-        Dim bPlotted As Boolean
 
         Try
 
@@ -92,9 +91,7 @@ Public NotInheritable Class CDonchianChannels
             bSeperateArrays = True
 
             ' oPlot is passed as Nothing. With bShouldPlot False, no oPlot member is reached.
-            bPlotted = Me.PlotIndicator(oDP, afLongIndicator, afShortIndicator, oIndicators, Nothing, False)
-
-            Return bPlotted
+            Return Me.PlotIndicator(oDP, afLongIndicator, afShortIndicator, oIndicators, Nothing, False)
 
         Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackInfo)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackInfo, False)

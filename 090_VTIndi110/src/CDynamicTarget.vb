@@ -360,7 +360,7 @@ Public NotInheritable Class CDynamicTarget
         '****
         ReDim anPivotEnd(oDP.NumRec - 1), anLenght(oDP.NumRec - 1), anSwingCount(oDP.NumRec - 1), anSwingHighX(oDP.NumRec - 1), anSwingLowX(oDP.NumRec - 1), afSwingHigh(oDP.NumRec - 1), afSwingLow(oDP.NumRec - 1), abSwingHigh(oDP.NumRec - 1)
         oCalcDP = oDP
-        oCalc = oCalcDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationWildersPivots, CType(-1, enuTerm), New Single() {nPivotStrength, nPivotCount, fLossAverage})
+        oCalc = oCalcDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationWildersPivots, enuTerm.enuTermNone, New Single() {nPivotStrength, nPivotCount, fLossAverage})
         ' The pivot calculation is rerun when its array does not cover every record. If it still
         ' does not match, nothing is drawn.
         If oCalc.ArrayNumRec(0) <> oDP.NumRec Then oCalc.Calculate(oCalcDP, 0)

@@ -104,7 +104,7 @@ Public NotInheritable Class CGapCounter
         ' Parameters 0 and 3 are rounded to Integer, and parameter 1 is passed as a Single.
         If oIndicators.indGapCounter(0, .NumRec, _
                            .ArrOpen, .ArrHigh, .ArrLow, .ArrClose, _
-                           CInt(ParameterValue(0)), CSng(ParameterValue(1)), eUnit, _
+                           CInt(ParameterValue(0)), ParameterValue(1), eUnit, _
                            CInt(ParameterValue(3)), bUpGap, bDownGap, _
                            afGapCtr) Then
 
@@ -185,7 +185,7 @@ Public NotInheritable Class CGapCounter
         ' The arguments match Plot, so the filter values match the drawn line.
         GetEntryFilterData = oIndicators.indGapCounter(0, .NumRec, _
                               .ArrOpen, .ArrHigh, .ArrLow, .ArrClose, _
-                              CInt(ParameterValue(0)), CSng(ParameterValue(1)), _
+                              CInt(ParameterValue(0)), ParameterValue(1), _
                               eUnit, CInt(ParameterValue(3)), _
                               bUpGap, bDownGap, _
                               afLongIndicator)

@@ -568,7 +568,7 @@ Partial Public Class CIndicatorLib
                     Case 3  'median
                         If (lSegmentEnd >= 0 And lSegmentStart >= 0 And lSegmentEnd >= lSegmentStart) Then
                             ReDim afTabSort(lSegmentEnd - lSegmentStart)
-                            For lSegment = lSegmentStart To CInt(lSegmentEnd)
+                            For lSegment = lSegmentStart To lSegmentEnd
                                 afTabSort(lSegment - lSegmentStart) = afData(lSegment)
                             Next lSegment
                             System.Array.Sort(Of Single)(afTabSort)
@@ -588,7 +588,7 @@ Partial Public Class CIndicatorLib
                         End If
                     Case 2  'weighted average
                         If (lSegmentEnd >= 0 And lSegmentStart >= 0 And lSegmentEnd >= lSegmentStart) Then
-                            For lSegment = lSegmentStart To CInt(lSegmentEnd)
+                            For lSegment = lSegmentStart To lSegmentEnd
                                 ' Each value gets the weight 1/count, so the sum ends as the plain
                                 ' mean of the segment.
                                 fSegmentReferenceValue = fSegmentReferenceValue + afData(lSegment) / (lSegmentEnd - lSegmentStart + 1)

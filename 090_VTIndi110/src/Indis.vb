@@ -813,7 +813,7 @@ Public NotInheritable Class CCOTIndex
         ' The loop runs only to the last report bar, so that bar must be below nRecs. Bars after
         ' it are never written and keep the 0 from the ReDim. Bars before the first report also
         ' hold 0, the starting value of fCOI.
-        For dateCurBar = 0 To CInt(anDate(nLength - 1))
+        For dateCurBar = 0 To anDate(nLength - 1)
 
             If dateCurBar = nAnchor Then
 

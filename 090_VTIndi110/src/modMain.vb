@@ -59,6 +59,6 @@ Module modMain
     ''' cache. The symbol type is always passed as -1, whatever the caller's symbol is.
     ''' </summary>
     Public Function GetClose(ByVal oMainDP As CNSDPBase, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
-        Return moDataArraysCache.GetData(oMainDP, sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), CCustomDataCache.enuField.Close)
+        Return moDataArraysCache.GetData(oMainDP, sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeInvalid, CCustomDataCache.enuField.Close)
     End Function
 End Module
