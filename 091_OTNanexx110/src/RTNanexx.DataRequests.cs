@@ -422,10 +422,7 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
 
     private DateTime DateTimeToLocal(DateTime serverDateTime)
     {
-        DateTime dateTime;
-
-        dateTime = moServerTimeZone.ConvertDateTo(serverDateTime, this.moLocalTimeZone, true);
-        return dateTime;
+        return moServerTimeZone.ConvertDateTo(serverDateTime, this.moLocalTimeZone, true);
     }
 
     private ServerSymbol GetServerSymbolByServerId(int serverId)
