@@ -316,7 +316,7 @@ Partial Public Class CBatchDownload
                             End If
                         End If
 
-                        'NS15-2107 Always update subscriptions whether they terminated today or not
+                        'Always update subscriptions whether they terminated today or not
                         If bData OrElse VelnoMex.modUtilityMain.goGlobals.DownloadPremiumSubscriptions Then
                             ' Data runs always save subscriptions. Subscription runs save them
                             ' only when premium subscriptions are enabled.

@@ -101,11 +101,11 @@ Partial Public Class CBatchDownload
                 If goOneHistoryFile IsNot Nothing AndAlso goOneHistoryFile.Exists Then
                     'Lock/unlock the binary stream once here, rather than repeatedly locking/unlocking the binary stream once for each history update.
                     If (bWroteToHistFile = True) Then
-                        Dim tBW As BinaryWriter = goOneHistoryFile.BeginWrite()
+                        Dim oBinWriter As BinaryWriter = goOneHistoryFile.BeginWrite()
                         Try
-                            goOneHistoryFile.UpdateSymbolData(tSymbol, False, True, True, tBW)
+                            goOneHistoryFile.UpdateSymbolData(tSymbol, False, True, True, oBinWriter)
                         Finally
-                            goOneHistoryFile.EndWrite(tBW)
+                            goOneHistoryFile.EndWrite(oBinWriter)
                         End Try
                     Else
                         goOneHistoryFile.UpdateSymbolData(tSymbol, tBars, nBarCount, False, False, Nothing)

@@ -202,7 +202,6 @@ Partial Public Class CBatchDownload
     Public Sub Refresh(ByVal nSymbolType As enuSymbolType) Implements ZenveLor.IOmniDataBatchDownload.Refresh
         Dim nativeStackTrace As String = String.Empty
         Try
-            ' TTP 4438
             RefreshCache(nSymbolType, True)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, nativeStackTrace) = True
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + nativeStackTrace, False)

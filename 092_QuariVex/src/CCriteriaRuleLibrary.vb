@@ -869,7 +869,7 @@ Public Class CCriteriaRuleLibrary
             ' Try to just remove the extra characters.
             sNewName = Regex.Replace(sCurrentName, "[^A-Za-z0-9]", "")
 
-            ' TTP 4165 Add check to see if the repaired name is too long.
+            ' Add check to see if the repaired name is too long.
             If moNamedFormulaMgr.IsValidName(sCurrentName) Then
                 sNewName = FindNewRuleName("NewCriteria", False)
                 Return False

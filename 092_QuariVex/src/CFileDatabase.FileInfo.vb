@@ -576,9 +576,7 @@ Partial Public Class CFileDatabase
 
         ' An impossible month or day throws ArgumentOutOfRangeException, which is not caught
         ' here.
-        Dim dDate As New Date(nYear, nMonth, nDay)
-
-        Return dDate
+        Return New Date(nYear, nMonth, nDay)
 
     End Function
 

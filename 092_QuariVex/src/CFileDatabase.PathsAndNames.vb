@@ -231,7 +231,6 @@ Partial Public Class CFileDatabase
   End Function
 
   Public Function GetHistoryPath(ByVal tSymbol As TypeSymbol) As String
-    Dim sPath As String
     Dim sSymbol As String
     Dim nPos As Integer
 
@@ -256,9 +255,7 @@ Partial Public Class CFileDatabase
 
     End If
 
-    sPath = GetHistoryPath(tSymbol.sCountry, tSymbol.nType) & "\" & SymbolToPath(sSymbol)
-
-    Return sPath
+    Return GetHistoryPath(tSymbol.sCountry, tSymbol.nType) & "\" & SymbolToPath(sSymbol)
   End Function
 
   '************************************************************************************
@@ -327,22 +324,16 @@ Partial Public Class CFileDatabase
   'GetHistoryFileName
   '************************************************************************************
   Public Function GetHistoryFileName(ByVal tSymbol As TypeSymbol) As String
-    Dim sFileName As String
-
     ' The folder uses the trimmed bond part but the name uses the whole encoded symbol: bond
     ' "X:123" gives "...\1\X{58}123.his".
-    sFileName = GetHistoryPath(tSymbol) & "\" & SymbolToFile(tSymbol.sSymbol) & HISTORY_EXT
-    Return sFileName
+    Return GetHistoryPath(tSymbol) & "\" & SymbolToFile(tSymbol.sSymbol) & HISTORY_EXT
   End Function
 
   '************************************************************************************
   'GetInfoFileName
   '************************************************************************************
   Public Function GetInfoFileName(ByVal tSymbol As TypeSymbol) As String
-    Dim sFileName As String
-
-    sFileName = GetHistoryPath(tSymbol) & "\" & SymbolToFile(tSymbol.sSymbol) & INFO_EXT
-    Return sFileName
+    Return GetHistoryPath(tSymbol) & "\" & SymbolToFile(tSymbol.sSymbol) & INFO_EXT
   End Function
 
   '************************************************************************************

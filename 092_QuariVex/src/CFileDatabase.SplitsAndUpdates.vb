@@ -105,7 +105,7 @@ ByVal bCacheCorr As Boolean, ByVal dDate As Date, ByVal bTimeStamps As Boolean, 
     Dim transactionCorr As New SortedList
     ' Starting at -1 makes the first correction count as a new group, for any real type other
     ' than -1. So a file is always opened before anything is added.
-    Dim eCurSymbolType As enuSymbolType = CType(-1, enuSymbolType)
+    Dim eCurSymbolType As enuSymbolType = enuSymbolType.enuSymbolTypeInvalid
     Dim eCurPriceType As enuPriceType
     Dim oCurFile As FileStream
     Dim sCurCorFile As String

@@ -483,7 +483,7 @@ Imports VelnoMex
     End Sub
 
     ' Reads through all bars checking that each bar is an increase from the prior bar
-    'This will verify that all bars are in order and unique TFS# 25489
+    'This will verify that all bars are in order and unique
     Private Function CheckDataIntegrity(ByVal tSymbol As TypeSymbol, ByVal adDate() As Date, ByVal afOpen() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal afVolume() As Single, ByVal afOpenInt() As Single, ByVal nNumBars As Integer) As Boolean
         Dim nIndex As Integer
 

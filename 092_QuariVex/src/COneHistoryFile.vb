@@ -1968,16 +1968,14 @@ Public Class COneHistoryFile
 
         Try
 
-            Dim oStream As Stream, oBinWriter As BinaryWriter
+            Dim oStream As Stream
 
             'Get the info about the symbols
             If Not LoadSymbolsInfo() Then _
                 Throw New ApplicationException("LoadSymbolsInfo failed. Cannot start writting to the file")
 
             oStream = New FileStream(msFileName, FileMode.Open, FileAccess.Write)
-            oBinWriter = New BinaryWriter(oStream, Encoding.ASCII)
-
-            Return oBinWriter
+            Return New BinaryWriter(oStream, Encoding.ASCII)
 
         Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & gsNEWLINE2 & _

@@ -1676,7 +1676,7 @@ Public Class COptionable
             ' * data but is not bound as usual by the SetData verb (see below) since that is called
             ' * on a shell contract (new) within the chain. The oUpdatedContract, however, is trapped by
             ' * the verb and ends up with weirdness like zero bid, increasing ask when the real deal
-            ' * in the chain has a level spread. Credit to TT-28; responsiveness requirement.
+            ' * in the chain has a level spread. Responsiveness requirement.
             ' *
             ' * SOLUTION: In this case the filter calls SetData with the chain value, not the
             ' *           incoming values.
@@ -2356,7 +2356,7 @@ Public Class COptionable
                      fImpliedVolatility, nNumDaysToExp, dOptionPrice) Then
                   Return 0
                Else
-                  Return CDbl(Math.Round(CDbl(dOptionPrice), 2))
+                  Return Math.Round(dOptionPrice, 2)
                End If
             Else
                If nWhere < 0 Then      ' earlier than the first record

@@ -103,7 +103,7 @@ Public Class COptionsDataManager
         Dim sNativeError As String = ""
 
         Try
-            'VTTasks-266: Terminate was running before initialize
+            'Terminate was running before initialize
             If moThreadSynch Is Nothing Then
                 Exit Sub
             End If
@@ -420,7 +420,6 @@ Public Class COptionsDataManager
 
             tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, IIf(goSecurity.AuthorizedOptionsModule2(), enuSymbolType.enuSymbolTypeOptionableEquityV2, enuSymbolType.enuSymbolTypeOptionableEquity))
 
-            'Configuration item 788
             If bChain Then
                 'download the option chain
                 oStopwatch.Restart()
@@ -895,7 +894,7 @@ Public Class COptionsDataManager
                 goProcess.ProcessIsCancelable = True
                 goProcess.ProcessMajor = TL("Downloading options modeled data...")
 
-                'FOP-44 need to refresh web.ini file before attempting these downloads
+                'Need to refresh web.ini file before attempting these downloads
                 goSignalWatch.GetWebINIFile(True)
 
                 Dim Result As Boolean = goGlobals.goOmniDataBatchDownload.DownloadBatch(hWndParent, _

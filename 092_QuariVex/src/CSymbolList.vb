@@ -2095,7 +2095,7 @@ Imports VTVBA110
                                 ' itself. Special names such as $INDEX and $SECTOR are tried
                                 ' first.
                                 If (oCriteriaRule.Symbol.Length <> 0) Then
-                                    tCurrentSymbol = New TypeSymbol(oCriteriaRule.Symbol, "", "", CType(-1, enuSymbolType))
+                                    tCurrentSymbol = New TypeSymbol(oCriteriaRule.Symbol, "", "", enuSymbolType.enuSymbolTypeInvalid)
                                     If Not ResolveSpecialSymbol(tCurrentSymbol, oSymbol, tCurrentSymbol) Then
                                         ' When the raw rule symbol is already a cache key,
                                         ' resolution is skipped and the cached result is reused. A

@@ -198,7 +198,7 @@ Partial Public Class CSymbolListManager
         LoadOmniScript(ScreenForNull(rsList.Fields("Script").Value, ""), oSymbolList, True)
 
         ' Only lists that are not query-based get a Symbols column.
-        If oSymbolList.IsQueryBased = False Then 'TTP 3423
+        If oSymbolList.IsQueryBased = False Then
             AddListDBField(oSymbolList, False)
         End If
 
@@ -350,7 +350,6 @@ Partial Public Class CSymbolListManager
                                     ' For example, account 42 gives "OVA42".
                                     oThisList.ListID = "OVA" & NumericToUS(nAccountId)
 
-                                    'fix for TTP-1900
                                     oThisList.SetDefaultOmniVestListProperties()
                                     '--------------------
 
@@ -359,7 +358,7 @@ Partial Public Class CSymbolListManager
                                 Next
                             End If
 
-                            'NBI 3857. Make sure we analyze the list in order to have the Analyzed column updated correctly.
+                            'Make sure we analyze the list in order to have the Analyzed column updated correctly.
                             If Me.mrsProfileLists IsNot Nothing Then
                                 SetListsAnalyzedFlag()
                                 UpdateAllAnalyzedList()

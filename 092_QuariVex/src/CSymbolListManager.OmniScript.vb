@@ -399,7 +399,7 @@ Partial Public Class CSymbolListManager
 
                     ' The lower-only and upper-only cases share this constructor, passing
                     ' False here and True for upper-only.
-                    oCriteriaRule = New CCriteriaRule(strOperatorSQL, strOperatorDisplay, CType(dtLowerValue, Decimal),
+                    oCriteriaRule = New CCriteriaRule(strOperatorSQL, strOperatorDisplay, dtLowerValue,
                                                       False, bUsePercent)
 
                     oCriteriaRule.CriteriaRuleType = enuCriteriaRuleType.enuFundamentalRangeLowerOnly

@@ -287,7 +287,7 @@ Partial Public Class CSymbolListManager
          For nIndex As Integer = 0 To sRequiredTables.Length - 1
             ' This uses the field directly and relies on OpenDatabaseObjects having created and
             ' opened it.
-            If (Not moDBSystemLists.TableExists(CStr(sRequiredTables(nIndex)))) Then
+            If (Not moDBSystemLists.TableExists(sRequiredTables(nIndex))) Then
                Log("{0}: Table does not exists. Upgrade to OmniScan with dbu files.", sRequiredTables(nIndex))
 
                bMissingTable = True

@@ -1002,7 +1002,7 @@ Public Class ctlNSTreeview
             Dim nJump As Integer = -CInt(e.Delta * SystemInformation.MouseWheelScrollLines / 120)
             ' A zero result does not scroll.
             If nJump Then
-                Call ScrollTreeview(CInt(nJump))
+                Call ScrollTreeview(nJump)
             End If
         Catch ex As Exception When modOTError.FilterNativeException( _
               System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)

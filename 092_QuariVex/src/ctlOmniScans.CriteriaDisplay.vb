@@ -66,7 +66,7 @@ Partial Public Class ctlOmniScans
         ' The Or keeps the flag set once any user list has changed.
         mbUserListsChanged = mbUserListsChanged Or SelectedList.IsUserList
 
-        'MLM 2222 fix for list items count, selection and rules not persisting in database
+        'Fix for list items count, selection and rules not persisting in database
         SaveScanSortValues(SelectedList)
 
         RaiseEvent ListRecalculated(SelectedList.ListID)
@@ -189,7 +189,7 @@ Partial Public Class ctlOmniScans
 
             Me.ctlNSTreeview.RefreshSelectedSymbolCount(bHasFocus, bEnsureSelectedVisible)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, False)
 
@@ -207,7 +207,7 @@ Partial Public Class ctlOmniScans
 
             Me.ctlNSTreeview.RefreshSymbolCount(hasFocus)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, False)
 
@@ -240,7 +240,7 @@ Partial Public Class ctlOmniScans
                 Next
 
                 For lCurrentIndex = 0 To SelectedList.CriteriaRules.Count - 1
-                    oCurrentRule = DirectCast(SelectedList.CriteriaRules.Item(lCurrentIndex), CCriteriaRule)
+                    oCurrentRule = SelectedList.CriteriaRules.Item(lCurrentIndex)
                     Dim oItem As ListViewItem
                     ' Existing rows are rewritten in place and only missing rows are appended, so
                     ' row N always shows CriteriaRules(N).
@@ -275,7 +275,7 @@ Partial Public Class ctlOmniScans
 
             Call EnableCriteriaRuleButtons()
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, False)
 
@@ -340,7 +340,7 @@ Partial Public Class ctlOmniScans
 
             Call RefreshCriteriaRuleDisplay()
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -367,7 +367,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -397,7 +397,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -415,7 +415,7 @@ Partial Public Class ctlOmniScans
 
             Call EnableCriteriaRuleButtons()
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -540,7 +540,7 @@ Partial Public Class ctlOmniScans
 
             Call CriteriaRuleUpdated(oCriteriaRule)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -560,7 +560,7 @@ Partial Public Class ctlOmniScans
             mnuLibrary.MenuItems.Clear()
             mnuLibrary.MenuItems.AddRange(GetLibraryMenuItems())
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -593,7 +593,7 @@ Partial Public Class ctlOmniScans
                 End If
             Next
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -616,7 +616,7 @@ Partial Public Class ctlOmniScans
             pnlTreeViewControls.Width = IIf(pnlListDefinition.Width < 312, pnlTreeViewControls.Width - (312 - pnlListDefinition.Width), pnlTreeViewControls.Width)
             pnlListDefinition.Width = Math.Max(pnlListDefinition.Width, 312)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -647,7 +647,7 @@ Partial Public Class ctlOmniScans
                 lvCriteriaRules.Columns(3).Width = 50
             End If
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -672,7 +672,7 @@ Partial Public Class ctlOmniScans
             grpStartLists.Height = IIf(grpCriteriaRules.Height < 150, grpStartLists.Height - (150 - grpCriteriaRules.Height), grpStartLists.Height)
             grpCriteriaRules.Height = Math.Max(150, grpCriteriaRules.Height)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -692,7 +692,7 @@ Partial Public Class ctlOmniScans
             ' grpCriteriaRules_Resize can shrink it.
             grpStartLists.Height = Math.Max(100, grpStartLists.Height)
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 
@@ -726,7 +726,7 @@ Partial Public Class ctlOmniScans
                 End If
             End If
 
-        Catch ex As Exception When DirectCast(FilterNativeException(Marshal.GetExceptionPointers(), sCaption), Boolean)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCaption)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCaption, True)
 

@@ -528,7 +528,7 @@ Partial Public Class ctlOmniScans
 
             If e.Label IsNot Nothing Then
 
-                sNewName = CStr(e.Label)
+                sNewName = e.Label
 
                 If SelectedFolder IsNot Nothing Then
 

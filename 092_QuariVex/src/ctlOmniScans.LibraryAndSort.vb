@@ -473,8 +473,8 @@ Partial Public Class ctlOmniScans
             ' Each root label must keep the form "X-Y" with single characters, because characters
             ' 0 and 2 are taken as the inclusive bounds. For example, "EPS Growth" gives 'E',
             ' which falls in "D-F".
-            oRootFrom = CChar(mnuRoot.Text.Chars(0))
-            oRootTo = (CChar(mnuRoot.Text.Chars(2)))
+            oRootFrom = mnuRoot.Text.Chars(0)
+            oRootTo = (mnuRoot.Text.Chars(2))
             ' The comparison is by character code and is case-sensitive. A name whose first letter
             ' is lower case, or that has no letter at all (oChar stays Chr(0)), matches no root
             ' and gets Nothing.

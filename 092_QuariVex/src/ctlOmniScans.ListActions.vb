@@ -60,8 +60,8 @@ Partial Public Class ctlOmniScans
 	Private Sub mnuStartLists_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStartLists.Popup
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
-			Dim bHaveSelectedLvItems As Boolean			'K4RI-1073
-			Dim bHaveMultipleLvItems As Boolean			'K4RI-1073
+			Dim bHaveSelectedLvItems As Boolean
+			Dim bHaveMultipleLvItems As Boolean
 
 			'First main menu item.  Add lists is not dependent on Listview item(s)
 			'but is dependent on proper treeview item(s)
@@ -147,7 +147,7 @@ Partial Public Class ctlOmniScans
 					'Add Starter List !!
 					Me.SelectedList.AddStartList(oList)
 
-					'K4RI-1073   extend to include profile on display.
+					'Extend to include profile on display.
 					oListView = lvStartLists.Items.Add(oList.ListNameWithProfile)
 					oListView.SubItems.Add(oList.CountText)
 					oListView.Tag = oList
@@ -276,7 +276,7 @@ Partial Public Class ctlOmniScans
 	''' Rebuilds the start list view from the selected list. Each item's Tag holds its CSymbolList,
 	''' which OnDeleteStartList relies on.
 	''' </summary>
-	Private Sub PopulateStartLists()		'K4RI-1073
+	Private Sub PopulateStartLists()
 		lvStartLists.Items.Clear()
 
 		Dim oListView As ListViewItem
@@ -285,7 +285,7 @@ Partial Public Class ctlOmniScans
 
 		If Me.SelectedList Is Nothing = False Then
 			For Each oStartList In Me.SelectedList.StartLists
-				oListView = lvStartLists.Items.Add(oStartList.ListNameWithProfile)		'K4RI-1073   extend to include profile on display.
+				oListView = lvStartLists.Items.Add(oStartList.ListNameWithProfile)		'Extend to include profile on display.
 				oListView.SubItems.Add(oStartList.CountText)
 				oListView.Tag = oStartList
 			Next
@@ -396,7 +396,7 @@ Partial Public Class ctlOmniScans
 		End Try
 	End Sub   'OnAddStaticList
 
-	Private Sub OnAddGroupList(ByVal sender As Object, ByVal e As System.EventArgs)					'K4RI-1119
+	Private Sub OnAddGroupList(ByVal sender As Object, ByVal e As System.EventArgs)
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			Dim oFolder As CNSTreeNodeFolder
@@ -470,18 +470,18 @@ Partial Public Class ctlOmniScans
 					' The calls below receive the new node through moTreeView.SelectedNode, so it
 					' must be selected first.
 					moTreeView.SelectedNode = oListNode
-					SetChildTreeNodeProperties(moTreeView.SelectedNode)		'K4RI-1137   when adding subnodes.
+					SetChildTreeNodeProperties(moTreeView.SelectedNode)		'When adding subnodes.
 					Me.ctlNSTreeview.RefreshSymbolCount(True)
 					' The flag is cleared before the rename step and EditList, so they run as if
 					' no add were in progress.
 					IsProcessing = False
 
-					'K4RI-1119   changed TrueFalse to bolean 'var'.
+					'Changed TrueFalse to bolean 'var'.
 					' don not rename custom group list; automathicaly uses gfxgrouping name.
 					If Not (nListType = IOmniScansList.enuListType.enuCustomGroup) Then
 						' Custom group lists keep the group's display name. Every other new list
 						' goes straight into rename.
-						Call OnRenameList(Nothing, Nothing)		'K4RI-1119   put in condition to trap custom group lists for renaming.
+						Call OnRenameList(Nothing, Nothing)		'Put in condition to trap custom group lists for renaming.
 					End If
 
 					RaiseEvent EditList(oList.ListID)
@@ -577,7 +577,7 @@ Partial Public Class ctlOmniScans
 				RaiseEvent ListAdded(oList.ListID)
 				RaiseEvent ListCheckStateChanged(oList.ListID, True)
 				moTreeView.SelectedNode = oNewListNode
-				SetChildTreeNodeProperties(moTreeView.SelectedNode)		'K4RI-1137   when adding subnodes.
+				SetChildTreeNodeProperties(moTreeView.SelectedNode)		'When adding subnodes.
 				Me.ctlNSTreeview.RefreshSymbolCount(True)
 				IsProcessing = False
 

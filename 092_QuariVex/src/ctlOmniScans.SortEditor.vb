@@ -55,7 +55,7 @@ Partial Public Class ctlOmniScans
                 If oList.SortCriteria Is Nothing Then
                     mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False, enuTradingSession.enuRTH, Editor.Enums.UserType.Institutional)
                 Else
-                    mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, CType(oList.SortCriteria.Timeframe, CPeriod), oList.SortCriteria.UseCurrentSessionOnly, oList.SortCriteria.TradingSession, Editor.Enums.UserType.Institutional)
+                    mfrmTechFormulaEditorSort.InitializeWithTimeframes("MarketScans Formula Builder", String.Empty, True, moListTimeframes, oList.SortCriteria.Timeframe, oList.SortCriteria.UseCurrentSessionOnly, oList.SortCriteria.TradingSession, Editor.Enums.UserType.Institutional)
                 End If
             Else
                 mfrmTechFormulaEditorSort.Initialize("OmniScan Formula Builder", String.Empty, False, False, Editor.Enums.UserType.Institutional)
@@ -510,7 +510,7 @@ Partial Public Class ctlOmniScans
         Try
 
             With txtIDEControl
-                .Anchor = CType(AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Right Or AnchorStyles.Bottom, AnchorStyles)
+                .Anchor = AnchorStyles.Left Or AnchorStyles.Top Or AnchorStyles.Right Or AnchorStyles.Bottom
                 .AllowDrop = True
                 .BorderStyle = BorderStyle.FixedSingle
                 .IsIconBarVisible = False

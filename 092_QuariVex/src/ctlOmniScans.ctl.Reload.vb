@@ -85,7 +85,7 @@ Partial Public Class ctlOmniScans
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
-            'TFS #5789 always refresh the list from the master table
+            'Always refresh the list from the master table
             goSymbolListManager.LoadCustomGroups(Nothing)
             ' Loading the groups and setting the analyzed flag happen even when the control is not
             ' initialized, so the manager's lists stay current without a tree to show them.
@@ -117,7 +117,6 @@ Partial Public Class ctlOmniScans
     End Sub
 
     Public Sub RefreshSymbolCount()
-        'TTP #8124
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -135,7 +134,6 @@ Partial Public Class ctlOmniScans
     ''' </summary>
     Public Sub UpdateListCount(ByVal sListId As String, ByVal nNewCount As Integer)
 
-        'TTP #6094
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try

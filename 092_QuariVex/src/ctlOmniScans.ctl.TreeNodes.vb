@@ -533,7 +533,7 @@ Partial Public Class ctlOmniScans
             If (oCurrentList.ContainsTimeframe(mnTimeframeFilter, moSelectedTimeframe, False)) Then
                 If oCurrentList.IsStatic Then
                     ' Static lists raise UpdateSymbolCount before their node is created.
-                    RaiseEvent UpdateSymbolCount(oCurrentList.ListID)     ' WebVue - #1077 - 06/18/2015 do all steps needed to see the static list in the treeview, so change has no impact
+                    RaiseEvent UpdateSymbolCount(oCurrentList.ListID)     ' Do all steps needed to see the static list in the treeview, so change has no impact
                 End If
                 ' Lists that have children use the folder-style icon.
                 nImageIndex = CInt(IIf(oCurrentList.HasChildren, enuIconIndex.enuLISTFOLDER, enuIconIndex.enuLIST))

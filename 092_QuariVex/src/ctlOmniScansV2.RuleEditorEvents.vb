@@ -96,7 +96,6 @@ Partial Public Class ctlOmniScansV2
 
     ''' <summary>
     ''' Handles the saving of changes to the criteria rule.
-    ''' Reference SH017-00766 for details.
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
@@ -137,7 +136,7 @@ Partial Public Class ctlOmniScansV2
             If bBroken Then
                 Dim response As MsgBoxResult
 
-                response = NSMsgBox("The current Criteria Rule failed to compile.  Would you like to make changes before closing the form?", CType(MsgBoxStyle.YesNo Or MsgBoxStyle.Question, MsgBoxStyle), "OmniScan Formula Builder")
+                response = NSMsgBox("The current Criteria Rule failed to compile.  Would you like to make changes before closing the form?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "OmniScan Formula Builder")
                 ' Setting DialogResult back to None cancels the pending close of the modal editor,
                 ' so the user stays in it to fix the formula. Answering No closes it with the rule
                 ' as saved.
@@ -605,7 +604,7 @@ Partial Public Class ctlOmniScansV2
         Try
             ' A selected list is required, because the new start list is added to it.
             If Me.SelectedList Is Nothing Then
-                NSMsgBox("You must have a List selected before performing this action.", CType(MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, MsgBoxStyle), "OmniScan")
+                NSMsgBox("You must have a List selected before performing this action.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Exclamation, "OmniScan")
                 Exit Sub
             End If
             Me.OnAddStartList()

@@ -429,7 +429,7 @@ Partial Public Class ctlOmniScansV2
                 lvCriteriaRules.BeginUpdate()
                 'Delete the rules.
                 For nRule = lvCriteriaRules.Items.Count - 1 To 0 Step -1
-                    If CBool(lvCriteriaRules.Items(nRule).Selected) Then
+                    If lvCriteriaRules.Items(nRule).Selected Then
                         goSymbolListManager.DeleteRule(SelectedList, nRule)
                         lvCriteriaRules.Items(nRule).Remove()
                     End If

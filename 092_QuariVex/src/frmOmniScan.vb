@@ -82,7 +82,6 @@ Public Class frmOmniScan
             Dim oLists As CSymbolListCollection
             Dim oList As CSymbolList
             Dim sSelectedListName As String
-            Dim bRetVal As Boolean
             Dim omtxMutex As Mutex
 
             oLists = goSymbolListManager.GetLists(False, "")
@@ -146,9 +145,7 @@ Public Class frmOmniScan
                 End If
 
                 ' The mutex stays held for as long as the dialog is open.
-                bRetVal = (ShowDialog() = Windows.Forms.DialogResult.OK)
-
-                Return bRetVal
+                Return (ShowDialog() = Windows.Forms.DialogResult.OK)
             Finally
                 ' In Finally so an error after the mutex is acquired never leaves it owned; this
                 ' block is reached only when WaitOne succeeded.
@@ -1139,7 +1136,7 @@ Public Class frmOmniScan
                     End If
 
                     ' Test if list contains symbols with decimal values.
-                    hasNoDecimals = hasNoDecimals OrElse CBool(Not ((oSymbol.Value - Math.Floor(oSymbol.Value)) = 0))
+                    hasNoDecimals = hasNoDecimals OrElse Not ((oSymbol.Value - Math.Floor(oSymbol.Value)) = 0)
 
                     If (isValueBoolean And hasNegativeValues And hasNoDecimals) Then
                         Exit For

@@ -132,9 +132,9 @@ Public Class frmTechFormulaEditor
             With txtIDEControl
 
                 ' Top, Right, Bottom, and left
-                .Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Top) _
+                .Anchor = ((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Top) _
                             Or System.Windows.Forms.AnchorStyles.Left) _
-                            Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                            Or System.Windows.Forms.AnchorStyles.Right
                 .IsIconBarVisible = True
                 .Location = New System.Drawing.Point(10, 20)
                 .ShowVRuler = True

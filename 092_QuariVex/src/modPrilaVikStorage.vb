@@ -915,7 +915,7 @@ Public Module modPrilaVikStorage
 		Dim sErrDesc As String = String.Empty
 
 		Try
-			Dim sSum As Single
+			Dim fSum As Single
 			Dim nIndex As Integer
 
 			' Returns 0 for a Nothing array, a zero count, or a range running past the end. A
@@ -925,12 +925,12 @@ Public Module modPrilaVikStorage
 			End If
 
 			For nIndex = nStartRec To nStartRec + nNumRecs - 1
-				sSum += afData(nIndex)
+				fSum += afData(nIndex)
 			Next
 
 			' Example: data {1, 2, 3, 4}, start 1, count 2 gives (2 + 3) / 2 = 2.5. The sum is
 			' kept as a Single.
-			Return sSum / nNumRecs
+			Return fSum / nNumRecs
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDesc)
 			LogError(ex, Err.Number, Err.Description, _

@@ -10,15 +10,13 @@ Module modTextUtils
   ''' --------------------------------------------------------------------------------
   Public Function ConvertBase64StringToASCII(ByVal sBase64String As String) As String
     Dim yBuffer() As Byte
-    Dim sASCII As String
 
     ' Convert.FromBase64String throws FormatException for malformed input and
     ' ArgumentNullException for Nothing; neither is caught here.
     yBuffer = Convert.FromBase64String(sBase64String)
     ' Bytes above 127 decode to "?", so text that was not pure ASCII comes back altered. Use the
     ' UTF8 pair for such data.
-    sASCII = Encoding.ASCII.GetString(yBuffer)
-    Return sASCII
+    Return Encoding.ASCII.GetString(yBuffer)
 
   End Function  'ConvertBase64StringToASCII
 
@@ -31,13 +29,11 @@ Module modTextUtils
   ''' --------------------------------------------------------------------------------
   Public Function ConvertASCIIStringToBase64(ByVal sASCIIString As String) As String
     Dim yBuffer() As Byte
-    Dim sBase64 As String
 
     ' Characters outside ASCII encode as "?", so decoding this result does not give back the
     ' original text.
     yBuffer = Encoding.ASCII.GetBytes(sASCIIString)
-    sBase64 = Convert.ToBase64String(yBuffer)
-    Return sBase64
+    Return Convert.ToBase64String(yBuffer)
 
   End Function  'ConvertASCIIStringToBase64
 
@@ -50,12 +46,10 @@ Module modTextUtils
   ''' --------------------------------------------------------------------------------
   Public Function ConvertBase64StringToUTF8(ByVal sBase64String As String) As String
     Dim yBuffer() As Byte
-    Dim sUTF8 As String
 
     ' Throws the same exceptions as the ASCII decoder for bad or missing input.
     yBuffer = Convert.FromBase64String(sBase64String)
-    sUTF8 = Encoding.UTF8.GetString(yBuffer)
-    Return sUTF8
+    Return Encoding.UTF8.GetString(yBuffer)
 
   End Function  'ConvertBase64StringToUTF8
 
@@ -68,13 +62,11 @@ Module modTextUtils
   ''' --------------------------------------------------------------------------------
   Public Function ConvertUTF8StringToBase64(ByVal sUTF8String As String) As String
     Dim yBuffer() As Byte
-    Dim sBase64 As String
 
     ' UTF-8 keeps every valid character, so ConvertBase64StringToUTF8 returns this string
     ' unchanged.
     yBuffer = Encoding.UTF8.GetBytes(sUTF8String)
-    sBase64 = Convert.ToBase64String(yBuffer)
-    Return sBase64
+    Return Convert.ToBase64String(yBuffer)
 
   End Function  'ConvertUTF8StringToBase64
 
