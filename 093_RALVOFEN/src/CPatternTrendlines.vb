@@ -286,7 +286,6 @@ Public Class CPatternTrendlines
         Dim sNativeInfo As String = String.Empty
         Try
 
-            Dim atNew() As TypePatternResult
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
 
@@ -295,8 +294,7 @@ Public Class CPatternTrendlines
             RunPatterns(nStartRec, nEndRec, oDP, oIndicatorLib, Nothing, atResults, _
                         slPatternData, slFormingData, Nothing)
 
-            atNew = modCommonPattern.GetResults(slPatternData)
-            Return atNew
+            Return modCommonPattern.GetResults(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -308,7 +306,6 @@ Public Class CPatternTrendlines
         Dim sNativeInfo As String = String.Empty
         Try
 
-            Dim atNew() As TypePatternData
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
 
@@ -317,9 +314,7 @@ Public Class CPatternTrendlines
             RunPatterns(0, oDP.NumRec - 1, oDP, oIndicatorLib, Nothing, Nothing, _
                         slPatternData, slFormingData, Nothing)
 
-            atNew = modCommonPattern.GetData(slPatternData)
-
-            Return atNew
+            Return modCommonPattern.GetData(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -331,7 +326,6 @@ Public Class CPatternTrendlines
         Dim sNativeInfo As String = String.Empty
         Try
 
-            Dim atNew() As TypePatternResult
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
 
@@ -340,8 +334,7 @@ Public Class CPatternTrendlines
             RunPatterns(nStartRec, nEndRec, oDP, oIndicatorLib, Nothing, atResults, _
                         slPatternData, slFormingData, afInd)
 
-            atNew = modCommonPattern.GetResults(slPatternData)
-            Return atNew
+            Return modCommonPattern.GetResults(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -623,7 +616,7 @@ Public Class CPatternTrendlines
 
         Do
             If CBool(CInt(mnPivotTerm) And nPivotTermBit) Then
-                If oTLData.InitPivotPoints(CType(nPivotTerm, enuTerm), oIndicatorLib) Then
+                If oTLData.InitPivotPoints(nPivotTerm, oIndicatorLib) Then
                     PatternTrendlineBreaks(nStartRec, nEndRec, oTLData, slPatternData, slFormingData)
                 End If
             End If

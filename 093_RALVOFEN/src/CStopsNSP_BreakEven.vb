@@ -56,7 +56,7 @@ Public Class CStopsNSP_BreakEven
         fThresHold = RoundLevel(fEntryValue + CSng(IIf(bLong, fThresHold, -fThresHold)), oDP.TickSize)
         fStopLevel = RoundLevel(fEntryValue + CSng(IIf(bLong, fStopLevel, -fStopLevel)), oDP.TickSize)
 
-        Return (CSng(fStopLevel))
+        Return fStopLevel
 
     End Function
 

@@ -270,11 +270,7 @@ Public Class CStopsNSP_TrailingProfit
   End Sub
 
   Private Function GetCushion(ByVal lEntry As Integer, ByVal lEnd As Integer, ByRef afArray() As Single, ByVal fStopLevel As Single, ByVal bLong As Boolean) As Single
-    Dim fCushion As Single
-
-    fCushion = CSng(IIf(bLong, afArray(lEntry) - fStopLevel, fStopLevel - afArray(lEntry)))
-
-    Return fCushion
+    Return CSng(IIf(bLong, afArray(lEntry) - fStopLevel, fStopLevel - afArray(lEntry)))
   End Function
 
   ''' <summary>

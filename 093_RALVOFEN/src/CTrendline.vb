@@ -2653,7 +2653,7 @@ Public Class CTrendline
         Dim sNativeInfo As String = String.Empty
         Try
             ' True only when the value is 0.
-            Return (nDir = 0)
+            Return (nDir = enuDirection.enuDirectionDown)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -2662,7 +2662,7 @@ Public Class CTrendline
     Public Shared Function ToXORBool(ByVal nData As enuDataSelection) As Boolean
         Dim sNativeInfo As String = String.Empty
         Try
-            Return (nData = 0)
+            Return (nData = enuDataSelection.Low)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

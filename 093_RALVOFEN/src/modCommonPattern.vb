@@ -415,15 +415,10 @@ Public Module modCommonPattern
     Public Function LineSlopeInDegrees(ByVal dSlope As Double) As Double
         Dim sError As String = String.Empty
         Try
-            Dim dTemp As Double
-
-
             '180 / PI = 1 radian which is why we are multiplying it with the arctan value
-            dTemp = Math.Atan(dSlope) * (180.0 / Math.PI)
-
             ' Finite slopes give values strictly between -90 and 90. An infinite slope gives ±90,
             ' and NaN stays NaN.
-            Return dTemp
+            Return Math.Atan(dSlope) * (180.0 / Math.PI)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)

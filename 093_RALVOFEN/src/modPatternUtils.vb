@@ -1275,7 +1275,6 @@ Public Module modPatternUtils
         Dim fUpperShadow As Single
         Dim fLowerShadow As Single
         Dim fDenom As Single
-        Dim nReturnValue As Integer
 
         ' A positive value is a falling bar, so the open is the body top. A negative value is a
         ' rising bar, where the close is the body top.
@@ -1296,9 +1295,7 @@ Public Module modPatternUtils
 
         ' The upper rank leads. For example, upper 2 and lower 1 give 21. Upper 0 and lower 3 give
         ' "03", which parses to 3.
-        nReturnValue = CInt(CStr(CInt(fUpperShadow)) & CStr(CInt(fLowerShadow)))
-
-        Return nReturnValue
+        Return CInt(CStr(CInt(fUpperShadow)) & CStr(CInt(fLowerShadow)))
 
     End Function
 
@@ -1623,7 +1620,7 @@ Public Module modPatternUtils
             For nI = 0 To UBound(atPatternData, 1)
                 bMatch = atPatternData(nI).nEndRec = nEndRec
                 If nStartRec >= 0 Then bMatch = bMatch And atPatternData(nI).nStartRec = nStartRec
-                If nTerm <> -1 Then bMatch = bMatch And atPatternData(nI).nTerm = nTerm
+                If nTerm <> enuTerm.enuTermNone Then bMatch = bMatch And atPatternData(nI).nTerm = nTerm
                 If sPatternCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sPatternCode = sPatternCode
                 If sSlopeCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sSlopeCode = sSlopeCode
                 If sTimeCode IsNot Nothing Then bMatch = bMatch And atPatternData(nI).sTimeCode = sTimeCode

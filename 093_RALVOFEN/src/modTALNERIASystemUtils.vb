@@ -118,8 +118,8 @@ Public Module modTALNERIASystemUtils
 
                                 ' And binds tighter than Or, so this reads (short And above) Or
                                 ' (long And below). A direction other than 1 or -1 never passes.
-                                If atResults(i).nDirection = -1 And fLastLineVal > fShortAbove _
-                                Or atResults(i).nDirection = 1 And fLastLineVal < fLongBelow _
+                                If atResults(i).nDirection = CPatternBase.enuSignalSign.enuShort And fLastLineVal > fShortAbove _
+                                Or atResults(i).nDirection = CPatternBase.enuSignalSign.enuLong And fLastLineVal < fLongBelow _
                                 Then
                                     'If you have to cross center to emit, only add those that originally crossed
                                     'and those that now cross in the right direction.
@@ -199,8 +199,8 @@ Public Module modTALNERIASystemUtils
                                 ' its own limit. fSlope is never negative, so -fSlope is never
                                 ' positive and the long test passes for every slope when
                                 ' fLongBelow > 0.
-                                If atResults(i).nDirection = -1 And fSlope > fShortAbove _
-                                Or atResults(i).nDirection = 1 And -fSlope < fLongBelow _
+                                If atResults(i).nDirection = CPatternBase.enuSignalSign.enuShort And fSlope > fShortAbove _
+                                Or atResults(i).nDirection = CPatternBase.enuSignalSign.enuLong And -fSlope < fLongBelow _
                                 Then
                                     atFiltResults(nIP) = atResults(i)
                                     nIP = nIP + 1
@@ -233,7 +233,6 @@ Public Module modTALNERIASystemUtils
         Dim dIntercept As Double
         Dim fY1 As Single
         Dim fY2 As Single
-        Dim fValue As Single
         Dim nX1 As Integer
         Dim nX2 As Integer
         Dim tPattern As modCommonPattern.structPatterns
@@ -254,8 +253,7 @@ Public Module modTALNERIASystemUtils
             fY2 = afInd(nX2)
 
             CLeastSquares.PointSlope(nX1, fY1, nX2, fY2, dSlope, dIntercept, 0)
-            fValue = CSng(CLeastSquares.Value(dSlope, dIntercept, nX3))
-            Return fValue
+            Return CSng(CLeastSquares.Value(dSlope, dIntercept, nX3))
         End If
 
         ' On any error the projected value is 0, and the callers compare that 0 against their
@@ -293,7 +291,7 @@ Public Module modTALNERIASystemUtils
             nXEnd = oDP.FindRecordByDate(atResults(i).dEndDate)
             If nXEnd <> -1 Then
                 ' Direction 1 means long. Any other value is treated as short.
-                nNewSig = CType(IIf(atResults(i).nDirection = 1, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), enuSignals)
+                nNewSig = CType(IIf(atResults(i).nDirection = CPatternBase.enuSignalSign.enuLong, enuSignals.enuSignalsLong, enuSignals.enuSignalsShort), enuSignals)
 
                 ' Only the first of several consecutive results ending on the same bar emits a
                 ' signal. Equal end bars that are not adjacent in the array are each plotted.
@@ -417,7 +415,7 @@ Public Module modTALNERIASystemUtils
             ' term 2. For example, a mask of 5 draws terms 0 and 2.
             For nTerm = 0 To 2
                 If (CInt(nSelectedPivotTerms) And i) <> 0 Then
-                    If .InitPivotPoints(CType(nTerm, enuTerm), oIndicators) Then
+                    If .InitPivotPoints(nTerm, oIndicators) Then
                         ' Lines from all selected terms collect in one oLines and are plotted in a
                         ' single call below. Extensions are never shown here.
                         GetPivotLines(nLineIndex, nExtensionIndex, False, oLines, oTLData)
