@@ -24,7 +24,6 @@ Partial Public Class CEquity
         Dim dPriceFactor As Double
         Dim dExchangeRate As Double
         Dim dMargin As Double
-        Dim dValue As Double
 
         ' A price factor of zero or less is treated as 1.
         dPriceFactor = TIIf(oEntry.PriceFactor > 0, oEntry.PriceFactor, 1.0#)
@@ -39,9 +38,7 @@ Partial Public Class CEquity
             dMargin = TIIf(oEntry.Margin > 0, oEntry.Margin, CDbl(oEntry.EntryPrice))
         End If
         ' Calculate profit/loss
-        dValue = dShares * dMargin + dShares * (fCurrentPrice - oEntry.EntryPrice) * dPriceFactor / dExchangeRate
-
-        Return dValue
+        Return dShares * dMargin + dShares * (fCurrentPrice - oEntry.EntryPrice) * dPriceFactor / dExchangeRate
 
     End Function
 

@@ -707,7 +707,6 @@ Partial Public Class CEquity
 
     <CLSCompliant(False)>
     Public Shared Function ReadBinaryData(ByVal oField As Field) As BinaryReader
-        Dim reader As BinaryReader
         Dim oStream As MemoryStream
         Dim daoChunk As Byte()
         Dim lLength As Integer
@@ -724,8 +723,7 @@ Partial Public Class CEquity
             lLength = oField.FieldSize
             daoChunk = CType(oField.GetChunk(0, lLength), Byte())
             oStream = New MemoryStream(daoChunk)
-            reader = New BinaryReader(oStream)
-            Return reader
+            Return New BinaryReader(oStream)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sExceptionInfo, False)
         End Try

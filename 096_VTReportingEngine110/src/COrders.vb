@@ -285,13 +285,13 @@ Friend Class COrderRecord
     ''' entry. The direction is passed as neutral-to-long or neutral-to-short from bLong.
     ''' </summary>
     Friend Function PctNetProfitSimple(ByVal oOrderData As COrderData, ByVal nNumBarsPerYear As Integer) As Single   'annualized percent return
-        Dim sox As modSignals.enuSigSign
+        Dim nSigSign As modSignals.enuSigSign
         'Use profit module to calculate percent net profit
         Dim oProfitData As CProfitData = New CProfitData
         If IsLong Then
-            sox = modSignals.enuSigSign.enuLong
+            nSigSign = modSignals.enuSigSign.enuLong
         Else
-            sox = modSignals.enuSigSign.enuShort
+            nSigSign = modSignals.enuSigSign.enuShort
         End If
         
         oProfitData.SymbolType = oOrderData.nSymbolType
@@ -303,7 +303,7 @@ Friend Class COrderRecord
         
         Dim tProfit As TypeProfit
         'for simulation engine, profit = score so doesn't need to be calculated separately
-        Call tProfit.Calculate(BarsInTrade, nNumBarsPerYear, oProfitData, CDbl(Commissions), sox, -1, EntryValue, -1, ExitValue)
+        Call tProfit.Calculate(BarsInTrade, nNumBarsPerYear, oProfitData, CDbl(Commissions), nSigSign, -1, EntryValue, -1, ExitValue)
         Return tProfit.fPctNet
     End Function
        
@@ -343,9 +343,7 @@ Friend Class COrderRecord
         
         If aoOrderTradePlan Is Nothing OrElse aoOrderTradePlan.Length = 0 Then Exit Function
         
-        Dim fAPR As Single
-        fAPR = (PctNetProfit(sSymbol, sCountry, sExchange, nSymbolType, dPriceFactor) / BarsInTrade) * nNumBarsPerYear
-        Return fAPR
+        Return (PctNetProfit(sSymbol, sCountry, sExchange, nSymbolType, dPriceFactor) / BarsInTrade) * nNumBarsPerYear
     End Function
         
 

@@ -333,10 +333,8 @@ Return rpt
 
         Try
 
-Dim key As String
-key = Nothing
 ' Always Nothing, so no request-specific part is added to the cache key.
-Return key
+Return Nothing
 
 
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strProcName)

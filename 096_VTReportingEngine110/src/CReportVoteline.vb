@@ -252,11 +252,9 @@ Public Class CachedCReportVoteline
 			' The following is the default implementation.
 			'You can change the return value based on the request object as parameter
 
-			Dim key As String = Nothing
-
 			' Nothing leaves cache-key selection to the engine, so requests are not told apart by
 			' any field of the request.
-			Return key
+			Return Nothing
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeInfo)
 			LogError(ex, _
 					 Err.Number, _

@@ -89,8 +89,7 @@ Public Class CachedCReportBrokerageScheduleD : Inherits System.ComponentModel.Co
         Dim nativeInfo As String = String.Empty
         Try 
             
-            Dim key As String = Nothing
-            Return key
+            Return Nothing
             
         Catch ex As System.Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), nativeInfo)
             Call ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, False)

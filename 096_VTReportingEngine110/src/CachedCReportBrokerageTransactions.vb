@@ -96,8 +96,7 @@ Public Class CachedCReportBrokerageTransactions
 
             ' Return Nothing to cache the report but not to serve it
             ' to any other consumers requesting the same information
-            Dim key As String = Nothing
-            Return key
+            Return Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strFilterDescr)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterDescr, False)
         End Try

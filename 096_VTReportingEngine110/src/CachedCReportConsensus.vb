@@ -138,8 +138,7 @@ Public Class CachedCReportConsensus
             ' This function will especially help you in setting cache per user when RAS is
             ' set to cache per user. You can use any of the conetxt information in RequestContext
             ' object passed in to come up with this key
-            Dim cacheKey As String = Nothing
-            Return cacheKey
+            Return Nothing
             ' } Disable error handling to allow native code debugging
         Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), nativeError)
             ' A failure here also yields Nothing, the same value as the normal path.

@@ -81,8 +81,7 @@ Public Class CachedCReportConsensusBin
         Try
             ' Returning Nothing supplies no custom key, leaving the cache key to the caching layer
             ' for every request.
-            Dim key As String = Nothing
-            Return key
+            Return Nothing
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & NativeError, False)
         End Try

@@ -82,8 +82,7 @@ Public Class CachedCReportEquity
 
         Try
             ' Nothing means no customized key, so caching uses the key it derives itself.
-            Dim key As String = Nothing
-            Return key
+            Return Nothing
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & NativeError, False)
         End Try

@@ -46,9 +46,8 @@ Public Class CachedCReportPatterns
 			'
 			' If you decide that you do not want this report to be cached,
 			' return null or String.Empty from GetCustomizedCacheKey()
-			Dim key As String = Nothing
 			' Every path, including a logged error, returns Nothing.
-			Return key
+			Return Nothing
 		Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ExceptionInfo)
 			ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + ExceptionInfo, False)
 		End Try

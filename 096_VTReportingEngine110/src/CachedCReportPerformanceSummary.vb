@@ -42,9 +42,7 @@ Public Class CachedCReportPerformanceSummary
     Public Overridable Function GetCustomizedCacheKey(ByVal request As RequestContext) As String Implements ICachedReport.GetCustomizedCacheKey
         Dim nativeStack As String = String.Empty
         Try
-            Dim key As String
-            key = Nothing
-            Return key
+            Return Nothing
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeStack, False)
         End Try
