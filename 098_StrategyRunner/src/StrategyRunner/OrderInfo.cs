@@ -74,18 +74,18 @@ namespace StrategyRunner
 				// The Type column is read as a byte and cast to enuSymbolType, so the column must
 				// hold a byte; any other column type makes Field<byte> throw, the catch logs it,
 				// and the rest of the fields stay at their defaults with an empty key.
-				Symbol = new SymbolInfo((string)order.Field<string>("Symbol"), (string)order.Field<string>("Country"), (string)order.Field<string>("Exchange"), (enuSymbolType)order.Field<byte>("Type")); // Type could be varchar in DB, so GetField will fail.
+				Symbol = new SymbolInfo(order.Field<string>("Symbol"), order.Field<string>("Country"), order.Field<string>("Exchange"), (enuSymbolType)order.Field<byte>("Type")); // Type could be varchar in DB, so GetField will fail.
 
 				// System rows carry SystemId and a ManualOrder flag; strategy rows carry
 				// StrategyId and are always treated as non-manual.
 				if (systems)
 				{
-					StrategyId = (int)order.Field<int>("SystemId");
+					StrategyId = order.Field<int>("SystemId");
 					ManualOrder = order.Field<bool>("ManualOrder");
 				}
 				else
 				{
-					StrategyId = (int)order.Field<int>("StrategyId");
+					StrategyId = order.Field<int>("StrategyId");
 					ManualOrder = false;
 				}
 
@@ -104,13 +104,13 @@ namespace StrategyRunner
 				TIF = (IOrder.enuTimeInForce)order.Field<byte>("TIF");
 				FundingStyle = order.Field<byte>("FundingStyle");
 				Action = (IOrder.enuOrderAction)order.Field<byte>("OrderAction");
-				Quantity = (int)order.Field<int>("Quantity");
-				QuantityPerc = (double)order.Field<double>("QuantityPerc");
-				Equity = (decimal)order.Field<decimal>("Equity");
+				Quantity = order.Field<int>("Quantity");
+				QuantityPerc = order.Field<double>("QuantityPerc");
+				Equity = order.Field<decimal>("Equity");
 				// ClosingOrder is always the inverse of OpeningOrder for orders loaded from a row.
-				OpeningOrder = (bool)order.Field<bool>("OpeningOrder");
-				ClosingOrder = (bool)!OpeningOrder;
-				LastPrice = (decimal)order.Field<decimal>("LastPrice");
+				OpeningOrder = order.Field<bool>("OpeningOrder");
+				ClosingOrder = !OpeningOrder;
+				LastPrice = order.Field<decimal>("LastPrice");
 
 				// Symbol, StrategyId and Date are all set by this point, so the key is complete.
 				// The Date setter has already built a key once, and this call rebuilds it after

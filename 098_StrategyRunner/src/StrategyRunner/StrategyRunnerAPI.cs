@@ -984,9 +984,7 @@ namespace StrategyRunner
                 System.Xml.XmlNode nodeStrategyDetails = xml.SelectSingleNode("/StrategyUploadDetails");
                 // SystemId defaults to "0" when the attribute is missing, so a return value of 0
                 // means the server gave no id. int.Parse throws on a value that is not numeric.
-                int systemId = int.Parse(modXmlUtils.GetXMLValue(nodeStrategyDetails, "@SystemId", "0"));
-
-                return systemId;
+                return int.Parse(modXmlUtils.GetXMLValue(nodeStrategyDetails, "@SystemId", "0"));
             }
             catch (Exception e)
             {

@@ -49,8 +49,7 @@ namespace StrategyRunner
             crc = CreateCRC32Table(crcTable, polynomial, crc);
 
             // now we run the overall hex of the file
-            string crcValue = CalculateCRCHashValue(stream, ref result, buffer, readSize, ref cnt, crcTable, ref tempVar);
-            return crcValue;
+            return CalculateCRCHashValue(stream, ref result, buffer, readSize, ref cnt, crcTable, ref tempVar);
           }
           catch (System.Exception ex)
           {
