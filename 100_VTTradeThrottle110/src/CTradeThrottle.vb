@@ -285,7 +285,7 @@ Public Class CTradeThrottle
         Dim sSafeBroker As String
         Dim sSafeAccount As String
 
-        Dim ootPos As IPositionManager
+        Dim oPositionMgr As IPositionManager
         Dim oOrder As IOrder
         Dim colOrders As List(Of IOrder)
         Dim enumOrders As List(Of IOrder).Enumerator
@@ -356,9 +356,9 @@ Public Class CTradeThrottle
 
                         With oTrade
 
-                            ootPos = VelnoMex.modUtilityMain.goBrokerManager.DefaultBroker.OpenPositionCollection.Position(.sAccount, .oSymbol.sSymbol, .oSymbol.sCountry, .oSymbol.sExchange, .oSymbol.nSymbolType)
+                            oPositionMgr = VelnoMex.modUtilityMain.goBrokerManager.DefaultBroker.OpenPositionCollection.Position(.sAccount, .oSymbol.sSymbol, .oSymbol.sCountry, .oSymbol.sExchange, .oSymbol.nSymbolType)
 
-                            If ootPos Is Nothing Then
+                            If oPositionMgr Is Nothing Then
 
                                 colOrders = VelnoMex.modUtilityMain.goBrokerManager.DefaultBroker.OpenOrderCollection.OrdersBySymbol(.sAccount, .oSymbol.sSymbol, .oSymbol.sCountry, .oSymbol.sExchange, .oSymbol.nSymbolType)
 
@@ -396,7 +396,7 @@ Public Class CTradeThrottle
 
                                 If .bLong Then
 
-                                    dLongPosValue += Math.Abs(ootPos.AllPositionsValue(moOTUtility, moDataManager))
+                                    dLongPosValue += Math.Abs(oPositionMgr.AllPositionsValue(moOTUtility, moDataManager))
 
                                     nLong += 1
 
@@ -410,7 +410,7 @@ Public Class CTradeThrottle
 
                                 Else
 
-                                    dShortPosValue += Math.Abs(ootPos.AllPositionsValue(moOTUtility, moDataManager))
+                                    dShortPosValue += Math.Abs(oPositionMgr.AllPositionsValue(moOTUtility, moDataManager))
 
                                     nShort += 1
 
