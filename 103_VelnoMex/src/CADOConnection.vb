@@ -579,7 +579,7 @@ Public Class CADOConnection
 
                     ' Every line needs at least three fields, because asValues(1) and asValues(2)
                     ' are read for all operations. A blank line throws IndexOutOfRangeException.
-                    asValues = sNextLine.Split(CType(macLineSeps, Char))
+                    asValues = sNextLine.Split(macLineSeps)
                     sOperator = asValues(0).Trim.ToUpper
                     sTable = asValues(1).Trim
                     sColumn = asValues(2).Trim

@@ -202,7 +202,7 @@ Public Class CAIProbe
             End Try
 		End Get
         Set(ByVal Value As Date)
-			mdDynamicDate = CDate(Value)
+			mdDynamicDate = Value
 		End Set
 	End Property
 
@@ -216,7 +216,7 @@ Public Class CAIProbe
             End Try
 		End Get
         Set(ByVal Value As Date)
-			mdDynamicStartDate = CDate(Value)
+			mdDynamicStartDate = Value
 		End Set
 	End Property
 

@@ -255,12 +255,9 @@ Public Class CDBUtils
         Dim sSource As String = String.Empty
 
         Try
-            Dim dClean As Date
-
             ' Rebuilding from the parts drops the sub-second part, and the result's Kind is
             ' Unspecified. For example, 10:15:30.750 becomes 10:15:30.
-            dClean = New Date(dDate.Year, dDate.Month, dDate.Day, dDate.Hour, dDate.Minute, dDate.Second)
-            Return dClean
+            Return New Date(dDate.Year, dDate.Month, dDate.Day, dDate.Hour, dDate.Minute, dDate.Second)
 
         Catch ex As Exception When ZenveLor.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sSource)
             ZenveLor.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)

@@ -839,7 +839,7 @@ Partial Public Class CPeriod
         Try
             ' These are set before the empty check, so empty or blank input returns periodicity
             ' -100 and compression 1 and leaves base and parameters as the caller had them.
-            nPeriodicity = -100
+            nPeriodicity = enuPeriodicity.enuPeriodInvalid
             nCompression = 1
 
             If sDescription Is Nothing OrElse sDescription.Trim.Length = 0 Then Exit Sub
@@ -950,7 +950,7 @@ Partial Public Class CPeriod
                 nPeriodicity = enuPeriodicity.enuPeriodAll
             ElseIf bTmp = (StrComp(GetDescription(-100, nCompression, nFormat), _
                                   sDescription, CompareMethod.Text) = 0) Then
-                nPeriodicity = -100
+                nPeriodicity = enuPeriodicity.enuPeriodInvalid
             End If
 
             ' Plain time-based periods are their own base. HeikinAshi is time based but also
@@ -1565,7 +1565,7 @@ Partial Public Class CPeriod
         Dim sProcName As String = String.Empty
         Dim nCompression As Short
         Try
-            Dim nPeriodicity As enuPeriodicity = -100,
+            Dim nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodInvalid,
                 nPos As Integer
 
             ' parse and extract our values
@@ -1575,53 +1575,53 @@ Partial Public Class CPeriod
             If nPos >= 1 And nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodDaily
             ' "ND" will not work, but this is not a problem in our case...
             nPos = InStr(sDescription, "W", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodWeekly
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodWeekly
             ' "MN" and "MO" come before the single "M", so "MONTHLY" and "2 MN" are read as
             ' monthly rather than minutely. InStr with Text compare ignores case.
             nPos = InStr(sDescription, "MN", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
             nPos = InStr(sDescription, "MO", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodMonthly
             nPos = InStr(sDescription, "Q", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodQuarterly
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodQuarterly
             nPos = InStr(sDescription, "Y", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodYearly
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 4 Then nPeriodicity = enuPeriodicity.enuPeriodYearly
             ' Minute, tick, volume and range markers may sit one position further, up to the fifth
             ' character, as the "M" in "120 M" does.
             nPos = InStr(sDescription, "M", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodMinutes
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodMinutes
             nPos = InStr(sDescription, "T", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodTicks
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodTicks
             nPos = InStr(sDescription, "V", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodVolume
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodVolume
             nPos = InStr(sDescription, "R", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodRange
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 5 Then nPeriodicity = enuPeriodicity.enuPeriodRange
 
             ' From here on, chart-type markers are found anywhere in the text, except "3L", which
             ' must start within the first three characters.
             nPos = InStr(sDescription, "3L", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 AndAlso nPos <= 3 Then nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 AndAlso nPos <= 3 Then nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
             nPos = InStr(sDescription, "RK", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
             nPos = InStr(sDescription, "RENKO", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodRenko
             nPos = InStr(sDescription, "HA", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
             nPos = InStr(sDescription, "HeikinAshi", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
             nPos = InStr(sDescription, "Point&Figure", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "P&F", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "PF", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
             nPos = InStr(sDescription, "KG", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
             nPos = InStr(sDescription, "KAGI", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodKagi
 
             nPos = InStr(sDescription, "PF", CompareMethod.Text)
-            If nPeriodicity = -100 AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid AndAlso nPos >= 1 Then nPeriodicity = enuPeriodicity.enuPeriodPointAndFigure
 
             ' Reads the longest numeric prefix of up to five characters, as GetTimeframe does.
             ' nCompression starts at 0, so text without digits ends with 1.
@@ -2162,7 +2162,7 @@ Partial Public Class CPeriod
     Public Sub Test(ByRef nNumTests As Integer, ByRef nNumFailed As Integer)
         Dim sProcName As String = String.Empty
         Try
-            Call TestPC(-100, nNumTests, nNumFailed)
+            Call TestPC(enuPeriodicity.enuPeriodInvalid, nNumTests, nNumFailed)
             Call TestPC(enuPeriodicity.enuPeriodTicks, nNumTests, nNumFailed)
             Call TestPC(enuPeriodicity.enuPeriodVolume, nNumTests, nNumFailed)
             Call TestPC(enuPeriodicity.enuPeriodRange, nNumTests, nNumFailed)
@@ -2190,14 +2190,14 @@ Partial Public Class CPeriod
         For enText = enuCPeriodDescription.enuRegular To CType(7, enuCPeriodDescription)
             For i = 1 To 15
                 Dim sDescription As String = GetDescription(nPeriodicity, i, enText)
-                Dim nPCtmp As enuPeriodicity = -100, nCMPtmp As Short = -5
+                Dim nPCtmp As enuPeriodicity = enuPeriodicity.enuPeriodInvalid, nCMPtmp As Short = -5
                 ' The lower-case input checks that GetTimeframe matches case-insensitively.
                 GetTimeframe(LCase$(sDescription), enText, nPCtmp, nCMPtmp, Nothing, Nothing, Nothing)
                 ' For -100 only the periodicity must come back; for the others the compression
                 ' must match as well.
                 If Not (nPeriodicity = nPCtmp And (i = nCMPtmp _
-                                                   Or nPeriodicity = -100 _
-                                                   Or nPeriodicity = 255)) Then
+                                                   Or nPeriodicity = enuPeriodicity.enuPeriodInvalid _
+                                                   Or nPeriodicity = enuPeriodicity.enuPeriodAll)) Then
                     nNumFailed += 1
                 End If
             Next i

@@ -34,7 +34,6 @@ Imports ZenveLor
         Try
             Dim strName As String
             Dim strServices As String
-            Dim aServiceIDs As String()
 
             strServices = GetServices(AppPath() & "\Database\")
 
@@ -61,8 +60,7 @@ Imports ZenveLor
                 strName = VB.Dir()
             Loop
 
-            aServiceIDs = Split(strServices, ",")
-            Return aServiceIDs
+            Return Split(strServices, ",")
         Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErr)
             LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErr, False)
         End Try

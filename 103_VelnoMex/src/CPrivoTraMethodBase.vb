@@ -357,11 +357,11 @@ Public MustInherit Class CPrivoTraMethodBase
             End If
 
             Dim bReturn As Boolean
-            Dim sortColDumb1 As SortedList(Of String, TypeThrottleTrade)
-            Dim sortColDumb2 As SortedList(Of String, TypeThrottleTrade)
-            ' bAutoPlay doubles as bSubmitTrades. sortColDumb1 receives the trades to open and
-            ' sortColDumb2 those to close; both stay Nothing when it is not switching time.
-            bReturn = DoDefaultAutoTrade(goGlobals.OT_Now(), bAutoPlay, sortColDumb1, sortColDumb2, sDebugMsg, sErrorMsg)
+            Dim colAvailableTradesToOpen As SortedList(Of String, TypeThrottleTrade)
+            Dim colAvailableTradesToClose As SortedList(Of String, TypeThrottleTrade)
+            ' bAutoPlay doubles as bSubmitTrades. colAvailableTradesToOpen receives the trades to open and
+            ' colAvailableTradesToClose those to close; both stay Nothing when it is not switching time.
+            bReturn = DoDefaultAutoTrade(goGlobals.OT_Now(), bAutoPlay, colAvailableTradesToOpen, colAvailableTradesToClose, sDebugMsg, sErrorMsg)
 
             If mfrmUI Is Nothing Then Return
             If bReturn = False Then
@@ -377,8 +377,8 @@ Public MustInherit Class CPrivoTraMethodBase
                 MsgBox(TL("Error: '%1'.", sErrorMsg), OKOnly, TL("Enter Trades"))
             Else
                 'Success
-                If sortColDumb1 Is Nothing OrElse sortColDumb1.Count = 0 Then
-                    If sortColDumb2 Is Nothing OrElse sortColDumb2.Count = 0 Then
+                If colAvailableTradesToOpen Is Nothing OrElse colAvailableTradesToOpen.Count = 0 Then
+                    If colAvailableTradesToClose Is Nothing OrElse colAvailableTradesToClose.Count = 0 Then
                         MsgBox(TL("No available trades."), OKOnly, TL("Enter Trades"))
                         Exit Sub
                     End If
@@ -386,7 +386,7 @@ Public MustInherit Class CPrivoTraMethodBase
 
                 ' frmThrottleOrders takes the trades to close first and the trades to open second.
                 Dim frmOrders As New frmThrottleOrders
-                frmOrders.Initialize(moDataManager, sortColDumb2, sortColDumb1, mbBaseThrottle, moOTUtility)
+                frmOrders.Initialize(moDataManager, colAvailableTradesToClose, colAvailableTradesToOpen, mbBaseThrottle, moOTUtility)
                 frmOrders.ShowDialog()
             End If
 
@@ -1461,12 +1461,12 @@ Public MustInherit Class CPrivoTraMethodBase
             sDebugText = ""
             If mfrmUI Is Nothing Then Exit Sub
 
-            Dim sortColDumb1 As SortedList(Of String, TypeThrottleTrade)
-            Dim sortColDumb2 As SortedList(Of String, TypeThrottleTrade)
+            Dim colAvailableTradesToOpen As SortedList(Of String, TypeThrottleTrade)
+            Dim colAvailableTradesToClose As SortedList(Of String, TypeThrottleTrade)
             Dim sErrorMsg As String
             ' A full pass without submitting, run for its debug text; the market-filter close can
             ' still submit orders.
-            DoDefaultAutoTrade(goGlobals.OT_Now(), False, sortColDumb1, sortColDumb2, sDebugText, sErrorMsg)
+            DoDefaultAutoTrade(goGlobals.OT_Now(), False, colAvailableTradesToOpen, colAvailableTradesToClose, sDebugText, sErrorMsg)
 
             If sDebugText.Trim.Length = 0 Then sDebugText = "Debug information is not available for this method."
 

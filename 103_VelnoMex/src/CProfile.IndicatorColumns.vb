@@ -65,8 +65,6 @@ Partial Public Class CProfile
 		Dim sErr As String = String.Empty
 
 		Try
-			Dim bRetVal As Boolean
-
 			Dim sSQL As String = "SELECT * From [Columns] WHERE [Class]='I'"
 			Dim oRS As Recordset = Nothing, oRSGlobal As Recordset = Nothing
 
@@ -115,8 +113,7 @@ Partial Public Class CProfile
 			If oRSGlobal IsNot Nothing Then oRSGlobal.Close()
 			' True only when no exception was raised. When the filter accepts an exception, it is
 			' logged and the function returns the default False.
-			bRetVal = True
-			Return bRetVal
+			Return True
 
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sErr, False)

@@ -63,7 +63,7 @@ Partial Public Class CProfile
             GetAnalyzeSettings = False         'default
             ' -100 means "use the profile's minimum periodicity and compression". Both arguments
             ' are replaced together.
-            If nMinPeriodicity = -100 Then
+            If nMinPeriodicity = enuPeriodicity.enuPeriodInvalid Then
                 nMinPeriodicity = mnMinPeriodicity
                 nMinCompression = mnMinCompression
             End If

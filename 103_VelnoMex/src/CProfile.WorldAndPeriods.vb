@@ -106,10 +106,7 @@ Partial Public Class CProfile
                 Return New CPeriod(nPeriodicity, nCompression, enuPeriodicity.enuPeriodMinutes, 1, String.Empty)
             End If
 
-            Dim oPeriod As CPeriod
-            oPeriod = goIDataServer.Period(nPeriodicity, nCompression)
-
-            Return oPeriod
+            Return goIDataServer.Period(nPeriodicity, nCompression)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEMsg, False)
@@ -149,7 +146,6 @@ Partial Public Class CProfile
         Dim sEMsg As String = String.Empty
         Dim nBasePeriodicity As ZenveLor.enuPeriodicity
         Dim nBaseCompression As Short
-        Dim nPeriod As ZenveLor.INSTradePeriodPC
 
         Try
             ' Time-based periods are looked up as they are; all others are first mapped to their
@@ -163,9 +159,7 @@ Partial Public Class CProfile
                 GetBasePeriodicity(nPeriodicity, nCompression, nBasePeriodicity, nBaseCompression, Nothing)
             End If
 
-            nPeriod = goTradePeriodMgr(nBasePeriodicity, nBaseCompression)
-
-            Return nPeriod
+            Return goTradePeriodMgr(nBasePeriodicity, nBaseCompression)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEMsg, False)

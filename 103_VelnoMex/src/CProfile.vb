@@ -372,7 +372,7 @@ Imports ZenveLor
             Try
                 Initialize(False)
                 ' Mode 0 is end-of-day, 1 is realtime and 2 is test.
-                IsEODProfile = (mnProfileMode = 0)
+                IsEODProfile = (mnProfileMode = enuProfileMode.enuEOD)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sREt)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sREt, False)
             End Try
@@ -384,7 +384,7 @@ Imports ZenveLor
             Dim sREt As String = String.Empty
             Try
                 Initialize(False)
-                IsRTProfile = (mnProfileMode = 1)
+                IsRTProfile = (mnProfileMode = enuProfileMode.enuRT)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sREt)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sREt, False)
             End Try
@@ -395,7 +395,7 @@ Imports ZenveLor
             Dim sREt As String = String.Empty
             Try
                 Initialize(False)
-                IsOmniScanProfile = (mnProfileMode = 0)
+                IsOmniScanProfile = (mnProfileMode = enuProfileMode.enuEOD)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sREt)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sREt, False)
             End Try
@@ -407,7 +407,7 @@ Imports ZenveLor
             Dim sREt As String = String.Empty
             Try
                 Initialize(False)
-                IsTestProfile = (mnProfileMode = 2)
+                IsTestProfile = (mnProfileMode = enuProfileMode.enuTest)
             Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sREt)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sREt, False)
             End Try

@@ -128,7 +128,7 @@ Partial Public Class CUtility
 
         Try
             Dim lCount As Integer
-            Dim xs As CPeriod
+            Dim oPeriod As CPeriod
             lCount = moTimeFrames.Count
             If lCount <= 0 Then
                 Return False
@@ -137,12 +137,12 @@ Partial Public Class CUtility
             ReDim aoPeriods(0 To lCount - 1)
 
             For lCount = 0 To moTimeFrames.Count - 1
-                xs = moTimeFrames.Values(lCount)
-                aoPeriods(lCount) = New CPeriod(xs)
+                oPeriod = moTimeFrames.Values(lCount)
+                aoPeriods(lCount) = New CPeriod(oPeriod)
                 ' The analysis flags are set explicitly after construction, so each copy carries
                 ' the source's flags whatever the copy constructor takes over.
-                aoPeriods(lCount).AnalyzeStrategies = xs.AnalyzeStrategies
-                aoPeriods(lCount).AnalyzePatterns = xs.AnalyzePatterns
+                aoPeriods(lCount).AnalyzeStrategies = oPeriod.AnalyzeStrategies
+                aoPeriods(lCount).AnalyzePatterns = oPeriod.AnalyzePatterns
             Next lCount
 
             Return True

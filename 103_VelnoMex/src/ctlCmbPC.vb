@@ -116,7 +116,7 @@ Public Class ctlCmbPC
                 oPeriod.SetPCFromFuzzyDescription(Text)
                 ' -100 is also what the Periodicity property reports for "no selection". Here it
                 ' means the text gave no period, and the typed text is left as it is.
-                If oPeriod.Periodicity = -100 Then
+                If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then
                     Exit Sub
                 End If
                 ' A compression of zero passes this check, but Click and SelectedIndexChanged will
@@ -322,7 +322,7 @@ Public Class ctlCmbPC
                 oPeriod = GetSelectedPeriod()
                 If oPeriod Is Nothing Then
                     ' -100 means nothing is selected, or the edit text matches no stored period.
-                    Periodicity = -100
+                    Periodicity = enuPeriodicity.enuPeriodInvalid
                 Else
                     Periodicity = oPeriod.Periodicity
                 End If
@@ -576,11 +576,11 @@ Public Class ctlCmbPC
             Else
                 oPeriod.Description = CStr(SelectedItem)
             End If
-            If oPeriod.Periodicity = -100 Then
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then
                 Exit Sub
             End If
             ' Both -100 and 255 suppress the event, as does a compression that is not positive.
-            If oPeriod.Periodicity = 255 Then
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodAll Then
                 Exit Sub
             End If
             If oPeriod.Compression > 0 Then
@@ -604,10 +604,10 @@ Public Class ctlCmbPC
             Else
                 oPeriod.Description = CStr(SelectedItem)
             End If
-            If oPeriod.Periodicity = -100 Then
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodInvalid Then
                 Exit Sub
             End If
-            If oPeriod.Periodicity = 255 Then
+            If oPeriod.Periodicity = enuPeriodicity.enuPeriodAll Then
                 Exit Sub
             End If
             If oPeriod.Compression > 0 Then

@@ -1083,7 +1083,7 @@ Public Class frmDataPeriodsAdd
     Private Sub InitializeBasePeriodCombo(ByVal aoAllPeriods() As CPeriod, ByVal bIncludeTicks As Boolean)
 
         Dim oPeriod As CPeriod
-        Dim desc_Renamed As String
+        Dim sDescription As String
         Dim i As Integer
 
         Dim bExists As Boolean
@@ -1103,20 +1103,20 @@ Public Class frmDataPeriodsAdd
                 ' Only non-calculated periods are offered as a base, so derived bars are never
                 ' built on other derived bars.
                 If Not CPeriod.IsCalculated(oPeriod.Periodicity) Then
-                    desc_Renamed = CPeriod.GetDescription(oPeriod, CPeriod.enuCPeriodDescription.enuNiceCaseTL)
+                    sDescription = CPeriod.GetDescription(oPeriod, CPeriod.enuCPeriodDescription.enuNiceCaseTL)
 
                     bExists = False
                     ' Duplicates are found by caption, not by periodicity and compression. The
                     ' first period with a given description wins, and the synthetic tick entry
                     ' takes part in the check.
                     For i = 0 To cmbBasedOnTimeframe.Items.Count - 1
-                        If CType(cmbBasedOnTimeframe.Items(i), ListItem).sCaption = desc_Renamed Then
+                        If CType(cmbBasedOnTimeframe.Items(i), ListItem).sCaption = sDescription Then
                             bExists = True
                         End If
                     Next
 
                     If Not bExists Then _
-                        cmbBasedOnTimeframe.Items.Add(New ListItem(oPeriod, desc_Renamed))
+                        cmbBasedOnTimeframe.Items.Add(New ListItem(oPeriod, sDescription))
                 End If
             Next oPeriod
         End If

@@ -228,7 +228,7 @@ Public Module modGraphUtils
 	Sub StringToByteArray(ByVal sVal As String, ByRef abyVal() As Byte)
 		Dim sErr As String
 		Dim i As Integer
-		Dim lLen_Renamed As Integer
+		Dim nLen As Integer
 
 		sErr = String.Empty
 		Try
@@ -237,8 +237,8 @@ Public Module modGraphUtils
 			' 0.
 			If Len(sVal) > UBound(abyVal) Then sVal = Mid(sVal, 1, UBound(abyVal) - 1)
 
-			lLen_Renamed = Len(sVal)
-			For i = 1 To lLen_Renamed
+			nLen = Len(sVal)
+			For i = 1 To nLen
 				abyVal(i - 1) = CByte(Asc(Mid(sVal, i, 1)))
 			Next i
 			' For an empty string the loop does not run and i stays 1, so only abyVal(0) is set to

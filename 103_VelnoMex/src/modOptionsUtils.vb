@@ -370,15 +370,12 @@ Partial Public Module modOptionsUtils
 
     Public Function MakeMonthThirdSaturday(ByVal dDate As Date) As Date
         Dim sNativeErr As String = String.Empty
-        Dim dRet As Date
 
         Try
 
 
             '*** Equities expire on the 3rd saturday of the month
-            dRet = MakeMonthThirdWeekday(dDate, DayOfWeek.Saturday)
-
-            Return dRet
+            Return MakeMonthThirdWeekday(dDate, DayOfWeek.Saturday)
 
         Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
@@ -394,7 +391,6 @@ Partial Public Module modOptionsUtils
     ''' </summary>
     Public Function MakeMonthThirdWeekday(ByVal dDate As Date, ByVal nWeekDay As DayOfWeek) As Date
         Dim sNativeErr As String = String.Empty
-        Dim dRet As Date
 
         Try
 
@@ -413,9 +409,7 @@ Partial Public Module modOptionsUtils
                 End If
             End While
 
-            dRet = dTryDate
-
-            Return dRet
+            Return dTryDate
 
         Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
@@ -1924,11 +1918,7 @@ Partial Public Module modOptionsUtils
 
         Try
 
-            Dim sExpDate As String = ""
-
-            sExpDate = masMonths(dExpDate.Month - 1) & " " & (dExpDate.Year.ToString.Substring(2))
-
-            Return sExpDate
+            Return masMonths(dExpDate.Month - 1) & " " & (dExpDate.Year.ToString.Substring(2))
 
         Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
@@ -2225,10 +2215,7 @@ Partial Public Module modOptionsUtils
 
         Try
 
-            Dim nITMOffset As Integer
-
-            nITMOffset = modOptionsUtils.GetITMOffset(bITM, oContracts, nCurContract, oOption, oDp.Close(nRec))
-            Return nITMOffset
+            Return modOptionsUtils.GetITMOffset(bITM, oContracts, nCurContract, oOption, oDp.Close(nRec))
 
         Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
@@ -2455,7 +2442,7 @@ Partial Public Module modOptionsUtils
         ' The seed is √(2/T) · |ln(S/K') + r·T|, where K' is the discounted strike. Since ln(S/K')
         ' already contains r·T, this equals √(2/T) · |ln(S/K) + 2·r·T|. S = K = 100, r = 0.05 and
         ' T = 0.25 give √8 × 0.025, about 0.0707. A put worth less than K' - S returns 0.
-        Dim correctedStrikePrice, sqrtTime As Double
+        Dim correctedStrikePrice As Double
         Dim sNativeErr As String = String.Empty
 
         Try
@@ -2470,8 +2457,7 @@ Partial Public Module modOptionsUtils
             End If
 
             'Classic seed formula for puts
-            sqrtTime = Math.Sqrt(2.0F / timeToExpiration) * Math.Abs(Math.Log(stockPrice / correctedStrikePrice) + interestRate * timeToExpiration)
-            Return sqrtTime
+            Return Math.Sqrt(2.0F / timeToExpiration) * Math.Abs(Math.Log(stockPrice / correctedStrikePrice) + interestRate * timeToExpiration)
 
         Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
