@@ -239,7 +239,6 @@ ErrorHandler:
 
         Dim sNativeStack As String = String.Empty
         Try
-            Dim aResults() As ZenveLor.CPatternBase.TypePatternResult
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
 
@@ -247,8 +246,7 @@ ErrorHandler:
             ' forming-line plot style.
             If oDP.NumRec <= nFORMINGLINE Then Return Nothing
             Call RunPatterns(nStartRec, nEndRec, oDP, oIndicatorLib, Nothing, atResults, slPatternData, slFormingData, Nothing)
-            aResults = modCommonPattern.GetResults(slPatternData)
-            Return aResults
+            Return modCommonPattern.GetResults(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -262,14 +260,11 @@ ErrorHandler:
         Try
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
-            Dim aPatternData() As ZenveLor.CPatternBase.TypePatternData
 
             If oDP.NumRec <= nFORMINGLINE Then Return Nothing
             ' Covers all records with no prior results, so the patterns are found from scratch.
             Call RunPatterns(0, oDP.NumRec - 1, oDP, oIndicatorLib, Nothing, Nothing, slPatternData, slFormingData, Nothing)
-            aPatternData = modCommonPattern.GetData(slPatternData)
-
-            Return aPatternData
+            Return modCommonPattern.GetData(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -283,15 +278,12 @@ ErrorHandler:
 
         Dim sNativeStack As String = String.Empty
         Try
-            Dim aResults() As ZenveLor.CPatternBase.TypePatternResult
             Dim slPatternData As New SortedList
             Dim slFormingData As New SortedList
 
             If oDP.NumRec <= nFORMINGLINE Then Return Nothing
             Call RunPatterns(nStartRec, nEndRec, oDP, oIndicatorLib, Nothing, atResults, slPatternData, slFormingData, afInd)
-            aResults = modCommonPattern.GetResults(slPatternData)
-
-            Return aResults
+            Return modCommonPattern.GetResults(slPatternData)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)

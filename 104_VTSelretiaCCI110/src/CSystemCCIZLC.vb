@@ -48,18 +48,15 @@ Public Class CSystemCCIZLC
 
     'NAME: Central Line Zero
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Dim nWarmup As Integer
         Dim sErr As String = String.Empty
 
         Try
 
 
             'Determine the beginning bar for printing or calculating signals
-            nWarmup = CInt(afMaxParam(0))
-
             ' CInt rounds the maximum of parameter 0 to the nearest integer. If an exception is
             ' caught, the function returns 0.
-            Return nWarmup
+            Return CInt(afMaxParam(0))
         Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErr)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try

@@ -47,14 +47,11 @@ Public Class CSystemWCIGhost
 
     'NAME: Trend Indicator - Selretia CCI Ghost
     Public Overrides Function WarmupPeriod(ByRef afMaxParam() As Single) As Integer
-        Dim nWarmup As Integer
         Dim sErr As String = String.Empty
 
         Try
             'Determine the beginning bar for printing or calculating signals
-            nWarmup = CInt(afMaxParam(0))
-
-            Return nWarmup
+            Return CInt(afMaxParam(0))
         Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErr)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
         End Try

@@ -65,11 +65,11 @@ Module modTALNERIASystemUtils
 
                 ' A short is kept when the projected line is above fShortAbove at the break bar. A
                 ' long is kept when it is below fLongBelow.
-                If (atResults(i).nDirection = enuSignalSign.Short And CBool(fLineValue > fShortAbove)) OrElse (atResults(i).nDirection = enuSignalSign.Long And CBool(fLineValue < fLongBelow)) Then
+                If (atResults(i).nDirection = enuSignalSign.Short And (fLineValue > fShortAbove)) OrElse (atResults(i).nDirection = enuSignalSign.Long And (fLineValue < fLongBelow)) Then
                     ' The Xor is true when the start value and the line value fall on opposite
                     ' sides of fCenterVal. For example, with center 0, a start of -50 and a line
                     ' value of 30 count as a cross.
-                    If (Not bMustCrossCenter) OrElse (bMustCrossCenter AndAlso CBool(fStartValue <= fCenterVal Xor fLineValue <= fCenterVal)) Then
+                    If (Not bMustCrossCenter) OrElse (bMustCrossCenter AndAlso (fStartValue <= fCenterVal Xor fLineValue <= fCenterVal)) Then
                         afSortedResults(nPatIndex) = atResults(i)
                         nPatIndex += 1
                     End If
@@ -105,7 +105,7 @@ Module modTALNERIASystemUtils
 
                 ' fAngleX is never negative, so the long test compares its negation with
                 ' fLongBelow.
-                If (atResults(i).nDirection = enuSignalSign.Short And CBool(fAngleX > fShortAbove)) OrElse (atResults(i).nDirection = enuSignalSign.Long And CBool(-fAngleX < fLongBelow)) Then
+                If (atResults(i).nDirection = enuSignalSign.Short And (fAngleX > fShortAbove)) OrElse (atResults(i).nDirection = enuSignalSign.Long And (-fAngleX < fLongBelow)) Then
                     afSortedResults(nPatIndex) = atResults(i)
                     nPatIndex += 1
                 End If
@@ -121,7 +121,6 @@ Module modTALNERIASystemUtils
     Private Function LineValue(ByVal nX3 As Integer, ByVal tResult As TypePatternResult, ByVal oDP As ZenveLor.CNSDPBase, ByVal afInd() As Single) As Single
         Dim bError As Boolean, tPat As modCommonPattern.structPatterns
         Dim nX1 As Integer, nX2 As Integer, fY1 As Single, fY2 As Single, dSlope As Double, dConst As Double
-        Dim fCurVal As Single
 
         'set up the trendline
         'Get the common pattern struct, and find point information
@@ -147,8 +146,7 @@ Module modTALNERIASystemUtils
         CLeastSquares.PointSlope(nX1, fY1, nX2, fY2, dSlope, dConst, 0)
 
         'find the current value
-        fCurVal = CSng(CLeastSquares.Value(dSlope, dConst, nX3))
-        Return fCurVal
+        Return CSng(CLeastSquares.Value(dSlope, dConst, nX3))
     End Function
 
     Public Sub RecordSignals(ByVal atResults() As TypePatternResult, ByVal oDP As ZenveLor.CNSDPBase, ByRef oSignals As ZenveLor.CSignalsBase, ByVal afInd() As Single)
