@@ -66,9 +66,8 @@ Public Module modPrimateUtils
       Dim sMonthCode, sYear As String
 
       modPrilaVikStorage.ParseFutureContract(sSymbol, sBase, sMonthCode, sYear)
-      ' sYear(1) is the second character of the year, so "08" contributes "8". The year text must
-      ' have at least two characters.
-      Return sBase & sMonthCode & "." & CStr(sYear(1))
+      ' ParseFutureContract gives the year's last digit, so "ESZ5" becomes "ESZ.5".
+      Return sBase & sMonthCode & "." & sYear
 
     Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
       'Let the native code handle any exceptions...
