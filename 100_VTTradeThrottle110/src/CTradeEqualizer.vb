@@ -231,6 +231,7 @@ Public Class CTradeEqualizer
         Dim nChokeTop As Integer
         Dim nLongTrades As Integer
         Dim nShortTrades As Integer
+        Dim nPricedTrades As Integer
         Dim dEquity As Double
         Dim dAvgPLPercent As Double
         Dim dWithPLPercent As Double
@@ -323,6 +324,7 @@ Public Class CTradeEqualizer
                     End If
                     If oTrade.dLastPrice > 0 Then
                         dAvgPLPercent += dWithPLPercent
+                        nPricedTrades += 1
                         ' dShortPLPercent holds the largest distance and dMinPLPercent the smallest.
                         dShortPLPercent = Math.Max(dShortPLPercent, dWithPLPercent)
                         dMinPLPercent = Math.Min(dMinPLPercent, dWithPLPercent)
@@ -332,8 +334,8 @@ Public Class CTradeEqualizer
             dTotalFunds = dLongFunds + dShortFunds
         End If
 
-        ' Averaged over open positions only; with none it stays 0.
-        If nLongTrades + nShortTrades > 0 Then dAvgPLPercent /= (nLongTrades + nShortTrades)
+        ' Averaged over the open positions that have a last price; with none it stays 0.
+        If nPricedTrades > 0 Then dAvgPLPercent /= nPricedTrades
 
         'DIRECTION METER
         lTarget = moTradeThrottle.ctlDirection.MeterHeight

@@ -278,6 +278,7 @@ Public Class CTradeThrottle
 
         Dim nLong As Integer
         Dim nShort As Integer
+        Dim nPricedPositions As Integer
 
         Dim colPositions As SortedList(Of String, TypeThrottleTrade)
         Dim oTrade As TypeThrottleTrade
@@ -426,6 +427,7 @@ Public Class CTradeThrottle
 
                                 If .dLastPrice > 0.0R Then
                                     dTotalChokePcnt += dOptionChoke
+                                    nPricedPositions += 1
 
                                     ' dActiveMinChoke tracks the widest position distance and
                                     ' dActiveMaxChoke the narrowest, both starting from the choke
@@ -452,8 +454,9 @@ Public Class CTradeThrottle
 
         End If
 
-        ' The choke meter's expected mark is the average distance over the positions held.
-        If nLong + nShort > 0 Then dTotalChokePcnt /= nLong + nShort
+        ' The choke meter's expected mark is the average distance over the positions held that
+        ' have a last price.
+        If nPricedPositions > 0 Then dTotalChokePcnt /= nPricedPositions
 
         nLongMeterHeight = moTradeThrottle.ctlDirection.MeterHeight
 
