@@ -461,17 +461,18 @@ Public Class ctlHistogramPlot
 
         If afDataMin Is Nothing Then Return
         If afDataMax Is Nothing Then Return
+        Dim nCount As Integer = mnNumX
+        If afDataMin.Length - 1 < nCount Then nCount = afDataMin.Length - 1
+        If afDataMax.Length - 1 < nCount Then nCount = afDataMax.Length - 1
 
-        If afDataMin.Length - 1 < mnNumX Then mnNumX = afDataMin.Length - 1
-        If afDataMax.Length - 1 < mnNumX Then mnNumX = afDataMax.Length - 1
 
-        If mnNumX < 1 Then Exit Sub
+        If nCount < 1 Then Exit Sub
 
-        fWidth = (Me.Width - mnXLeft - mnXRight) / (mnNumX - 0)
+        fWidth = (Me.Width - mnXLeft - mnXRight) / (nCount - 0)
         fHScale = (Me.Height - mnYBottom - mnYTop) / (fScale - 0)
         fMaxRep = fWidth / 3
-        Dim aoRectangle(0 To mnNumX - 1) As System.Drawing.RectangleF
-        For nX = 1 To mnNumX
+        Dim aoRectangle(0 To nCount - 1) As System.Drawing.RectangleF
+        For nX = 1 To nCount
             With aoRectangle(nX - 1)
                 .X = CInt((nX - 0.5) * fWidth + mnXLeft - fMaxRep / 2)
                 ' Range bars run from the max value down to the min value on a zero-based scale
@@ -484,7 +485,7 @@ Public Class ctlHistogramPlot
 
         oColor = IIf(mbShowlong, System.Drawing.Color.Green, System.Drawing.Color.Red)
 
-        oPen = New System.Drawing.Pen(oColor, IIf(mnNumX > mnYTop, 1, 2))
+        oPen = New System.Drawing.Pen(oColor, IIf(nCount > mnYTop, 1, 2))
         oGraphics.DrawRectangles(oPen, aoRectangle)
         oPen.Dispose()
 
