@@ -3764,7 +3764,6 @@ ExitProc:
             Dim nTotalValue As Single
             Dim i As Integer
             Dim nLeg As Integer
-            Dim oOptionContract As IOptionContract = Nothing
 
             Dim oOrderTradePlanBucket As SortedList(Of Short, COrderTradePlan)
             oOrderTradePlanBucket = GetSecurityByLegID(oOrder)
@@ -3780,15 +3779,19 @@ ExitProc:
             ' range where every sum is negative returns 0.
             nHighest = 0
 
+            ' The option contract of each non-main leg is looked up once, before the bar loop.
+            Dim aoLegContract(oOrderTradePlanBucket.Count - 1) As IOptionContract
+            For nLeg = 0 To oOrderTradePlanBucket.Count - 1
+                If Not oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then aoLegContract(nLeg) = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
+            Next nLeg
+
             For i = oOrder.nEntryRec To oOrder.nExitRec
                 nTotalValue = 0
                 For nLeg = 0 To oOrderTradePlanBucket.Count - 1
                     If oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then
                         nTotalValue += oDP.High(i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     Else
-                        ' The option contract is looked up for each non-main leg.
-                        oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
-                        nTotalValue += oOptionContract.HistHigh(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
+                        nTotalValue += aoLegContract(nLeg).HistHigh(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     End If
                 Next nLeg
                 If nHighest < nTotalValue Then nHighest = nTotalValue
@@ -3896,8 +3899,6 @@ ExitProc:
             Dim i As Integer
             Dim nLeg As Integer
 
-            Dim oOptionContract As IOptionContract = Nothing
-
             Dim oOrderTradePlanBucket As SortedList(Of Short, COrderTradePlan)
             oOrderTradePlanBucket = GetSecurityByLegID(oOrder)
             If oOrderTradePlanBucket Is Nothing Then
@@ -3910,14 +3911,19 @@ ExitProc:
 
             nLowest = Single.MaxValue
 
+            ' The option contract of each non-main leg is looked up once, before the bar loop.
+            Dim aoLegContract(oOrderTradePlanBucket.Count - 1) As IOptionContract
+            For nLeg = 0 To oOrderTradePlanBucket.Count - 1
+                If Not oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then aoLegContract(nLeg) = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
+            Next nLeg
+
             For i = oOrder.nEntryRec To oOrder.nExitRec
                 nTotalValue = 0
                 For nLeg = 0 To oOrderTradePlanBucket.Count - 1
                     If oOrderTradePlanBucket.Values(nLeg).bMainSymbol Then
                         nTotalValue += oDP.Low(i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     Else
-                        oOptionContract = oDP.OptionData.GetHistOptionContract(oOrderTradePlanBucket.Values(nLeg).oTradeOnSymbolX.sSymbol)
-                        nTotalValue += oOptionContract.HistLow(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
+                        nTotalValue += aoLegContract(nLeg).HistLow(oDP, i) * oOrderTradePlanBucket.Values(nLeg).fQuantity
                     End If
                 Next nLeg
                 If nLowest > nTotalValue Then nLowest = nTotalValue
