@@ -490,7 +490,6 @@ Partial Public Class ctlOmniScans
 
 			End If
 
-			IsProcessing = False
 		Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
 			LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		Finally

@@ -457,7 +457,6 @@ Partial Public Class ctlOmniScansV2
 
                 End If
             End If
-            IsProcessing = False
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, False)
@@ -617,8 +616,6 @@ Partial Public Class ctlOmniScansV2
                     End If
                 End If
             End If
-
-            IsProcessing = False
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNativeError, False)
