@@ -251,7 +251,7 @@ Public Class CStops_PositionFixedProfit
 
 
         'Calculations already take place on the day after the entry.  Therefore,
-        '         the lEntryPrice and lEntryRec have to be adjusted.
+        'the lEntryPrice and lEntryRec have to be adjusted.
         'Determine initial profit level
         If lEntryRec = oDP.NumRec - 1 Then
             ' An entry on the last bar has no later close to use, so its own close is taken.

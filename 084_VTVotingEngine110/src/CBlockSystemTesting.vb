@@ -83,7 +83,7 @@ Imports ZenveLor.modMain
         ApplySettings(oIni)
 
         'If we have loaded the block then we need to mark as dirty 
-        '              so that we re-save the block settings when we save the profile.
+        'so that we re-save the block settings when we save the profile.
         mbDirty = True
         mdSettingsDate = Now
 

@@ -1991,7 +1991,7 @@ Public Module modAIUtils
 
 					If Not bForceAddFormula Then
 						' Signal 0 means the input is used for both sides.
-						nType = VelnoMex.modAITypes.enuAISignalType.enuBoth 'neither long or short
+						nType = VelnoMex.modAITypes.enuAISignalType.enuBoth
 						sSQL = "INSERT INTO [" & sUniqueID & CStr(IIf(bGA, "_GAGenes", "_NNInputs")) & "] ([Number], [Measurement], [Symbol], [Tolerance], [Signal], [Type]" & _
 						CStr(IIf(bGA, ", [DisabledLong], [DisabledShort], [IterationsLong], [IterationsShort]", "")) & ") VALUES (" & _
 						CStr(nCount) & ", '" & VelnoMex.modDBUtils.SQLFixup(sName) & "', '" & VelnoMex.modDBUtils.SQLFixup(sSymbol) & "', " & CStr(nTolerance) & ", " & CStr(nType) & ", " _

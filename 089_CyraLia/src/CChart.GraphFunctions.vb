@@ -569,7 +569,7 @@ Partial Public Class CChart
 	End Sub
 
 	Private Sub RenderLine(ByVal nArea As enuChartArea, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal lColor As Integer, Optional ByVal bPixelAdjustHeight As Boolean = False, Optional ByVal nFlags As enuLineFlags = 0)
-		Dim fX As Single, fWidth As Single, fY As Single, fHeight As Single, tempType As enuLineFlags
+		Dim fX As Single, fWidth As Single, fY As Single, fHeight As Single
 
 		ConvertCoordinates(nArea, True, fX1, fY1, fX, fY)
 		' The second point's device coordinates go into fWidth and fHeight and are passed to
@@ -580,8 +580,7 @@ Partial Public Class CChart
 		If bPixelAdjustHeight And (fY = fHeight) Then
 			fY = fY - 0.5! : fHeight = fHeight + 0.5!
 		End If
-           tempType = nFlags
-           moPicture.Line(tempType, fX, fY, fWidth, fHeight, lColor)
+           moPicture.Line(nFlags, fX, fY, fWidth, fHeight, lColor)
 	End Sub
 
 	Private Function Clip(ByVal nArea As enuChartArea, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean

@@ -787,8 +787,8 @@ continue_for:
 
 
     ''' <summary>
-    ''' Returns, by position u, the SubProgIds of template plots whose ProgID matches sProgID,
-    ''' ignoring case, or -1 once u passes the last match. The list is rebuilt from the template on
+    ''' Returns, by position mnSubProgIDIndex, the SubProgIds of template plots whose ProgID matches sProgID,
+    ''' ignoring case, or -1 once mnSubProgIDIndex passes the last match. The list is rebuilt from the template on
     ''' every call, so template changes between calls shift positions.
     ''' </summary>
     Private Function GetNextSubProgID(ByVal sProgID As String, ByVal bInitialize As Boolean) As Integer

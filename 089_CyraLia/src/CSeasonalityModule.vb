@@ -688,7 +688,7 @@ Partial Public Class CSeasonalityModule
       moColorDownBelow = goProfileIni.LoadData("SeasonalityModule", "ColorDownBelow", moColorDownBelow)
       mfThresholdAvg = goProfileIni.LoadData("SeasonalityModule", "ThresholdAvg", mfThresholdAvg)
       mfThresholdDirectional = goProfileIni.LoadData("SeasonalityModule", "ThresholdDirectional", mfThresholdDirectional)
-      mdStartDate = goProfileIni.LoadData("SeasonalityModule", "StartDate", CDate(#1/1/1990#))
+      mdStartDate = goProfileIni.LoadData("SeasonalityModule", "StartDate", #1/1/1990#)
       mdEndDate = goProfileIni.LoadData("SeasonalityModule", "EndDate", Now)
       mbShowStats = goProfileIni.LoadData("SeasonalityModule", "ShowStats", mbShowStats)
       mnPeriod = CType(goProfileIni.LoadData("SeasonalityModule", "Period", -1), enuSeasonalityPeriodicity)

@@ -351,7 +351,6 @@ Partial Public Class CSymbolListManager
                                     oThisList.ListID = "OVA" & NumericToUS(nAccountId)
 
                                     oThisList.SetDefaultOmniVestListProperties()
-                                    '--------------------
 
                                     oThisList.Count = nNumOrdersPos
                                     oFolder.AddList(oThisList)

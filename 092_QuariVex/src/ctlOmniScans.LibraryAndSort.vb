@@ -474,7 +474,7 @@ Partial Public Class ctlOmniScans
             ' 0 and 2 are taken as the inclusive bounds. For example, "EPS Growth" gives 'E',
             ' which falls in "D-F".
             oRootFrom = mnuRoot.Text.Chars(0)
-            oRootTo = (mnuRoot.Text.Chars(2))
+            oRootTo = mnuRoot.Text.Chars(2)
             ' The comparison is by character code and is case-sensitive. A name whose first letter
             ' is lower case, or that has no letter at all (oChar stays Chr(0)), matches no root
             ' and gets Nothing.
