@@ -287,10 +287,13 @@ Partial Public Class CFileDatabase
             ' Make sure the data drive is mapped. Ignore if already mapped
             If Not DirectoryExists(sDrive) Then
 
-                ' Builds "USE <drive> <share> <password> /USER:<user>". A non-zero exit code from
-                ' NET aborts initialization with a config error.
-                sArguments = String.Format("USE {0} {1} {2} /USER:{3}", sDrive, sShare, sPassword, sUser)
-                oProcess = Process.Start("NET.EXE", sArguments)
+                ' Builds "USE <drive> <share> * /USER:<user>": the * makes NET read the password,
+                ' which is given on its standard input, not on the command line. A non-zero exit
+                ' code from NET aborts initialization with a config error.
+                sArguments = String.Format("USE {0} {1} * /USER:{2}", sDrive, sShare, sUser)
+                oProcess = Process.Start(New ProcessStartInfo("NET.EXE", sArguments) With {.UseShellExecute = False, .RedirectStandardInput = True})
+                oProcess.StandardInput.WriteLine(sPassword)
+                oProcess.StandardInput.Close()
                 oProcess.WaitForExit()
                 If oProcess.ExitCode <> 0 Then
                     Throw New CNSException(enuNSError.enuConfigError, String.Format("Couldn't map the database drive. NET process exit code={0}", oProcess.ExitCode))
