@@ -1550,6 +1550,8 @@ Public Class CTokenize
         ' For "If a > 1 Then x = 1 Else x = 2", Then is at 4 and Else at 8. The condition is
         ' words 1 to 3, the Then part words 5 to 7, and the Else part words 9 to 11.
         oThenStatement = Tokenize(sStatement, nLineNumber, colVars, oInfo)
+        ' The Else part's Tokenize resets the status, so an error in the Then part ends here.
+        If Not oInfo.oStatus.bOK Then Return False
         sStatement = String.Join(" ", asWords, nElsePos + 1, asWords.Length - nElsePos - 1)
         oElseStatement = Tokenize(sStatement, nLineNumber, colVars, oInfo)
       Else

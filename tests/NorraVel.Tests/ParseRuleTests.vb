@@ -138,6 +138,12 @@ Public Class ParseRuleTests
     End Sub
 
     <Fact>
+    Public Sub SingleLineIfReportsAnErrorInItsThenPartBeforeAValidElsePart()
+        Assert.Equal("Line: 1; 'GoTo' statement is not allowed in OmniLanguage/OmniScript.",
+                     ParseError("If Close > Open Then GoTo Done Else Signal = ShortSignal"))
+    End Sub
+
+    <Fact>
     Public Sub LineContinuationJoinsOnlyAfterASpace()
         Assert.Contains("afReturn(Bar) = (Close(Bar) + Open(Bar))", ParseOK("Return C + _" & vbCrLf & " O", True))
         Assert.Equal("Line: 1; Space or tab is required before '_' character!", ParseError("Return C +_" & vbCrLf & " O"))
