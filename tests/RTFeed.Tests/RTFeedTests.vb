@@ -139,6 +139,15 @@ Public Class RTFeedTests
         Assert.Equal(0, CInt(mcolBars(nHandle)(0)))
     End Sub
 
+    <Fact>
+    Public Sub InitializingAgainDeliversTheNewSessionsEvents()
+        ' As the data server connects once more (Connect to Datafeed a second time).
+        mbConnected = False
+        moManager.Initialize("", "user", "password", 30)
+        WaitFor(Function() mbConnected)
+        Assert.False(mbOffUIThread)
+    End Sub
+
 #Region "IRTManagerEvents"
     Private Sub OnEvent()
         If Thread.CurrentThread.ManagedThreadId <> mnUIThread Then mbOffUIThread = True
