@@ -69,6 +69,7 @@ Partial Public Class CRTData
         Dim nFieldsContributing As Integer
         Dim nIndex2 As Integer
         Dim nMemberRTData As Integer
+        Dim nMembersWithBars As Integer
         Dim oDP As VTVotingEngine110.CDP
         Dim oRTData As CRTData
         Dim aryOpen() As Single = New Single(0) {}
@@ -109,8 +110,6 @@ Partial Public Class CRTData
                 End If
             Next oRTData
 
-            nMemberRTData = mcolRTData.Count
-
             ' Pair traders bypass averaging entirely and rebuild the spread series.
             If mbPairTrader Then
                 UpdatePairTraderSpread(nIndex)
@@ -145,13 +144,15 @@ Partial Public Class CRTData
                 Dim dCompStartDate As Datetime = Date.MaxValue
                 Dim dCompEndDate As Datetime = Date.MinValue
                 ' The composite spans from the earliest first bar to the latest last bar over the
-                ' included members.
+                ' included members, which are counted with and without bars for the averages below.
                 For Each oRTData In mcolRTData.Values
                     If bHasMixedData = False OrElse _
                       oRTData.SymbolType <> enuSymbolType.YieldCurveSpot Then
+                        nMemberRTData = nMemberRTData + 1
                         oDP = CType(oRTData.DPObject(maryPCS(nIndex).oPeriod.Periodicity, _
                             maryPCS(nIndex).oPeriod.Compression), VTVotingEngine110.CDP)
                         If oDP.NumRec > 0 Then
+                            nMembersWithBars = nMembersWithBars + 1
                             If oDP.Date(oDP.NumRec - 1) > dCompEndDate Then
                                 dCompEndDate = oDP.Date(oDP.NumRec - 1)
                             End If
@@ -268,20 +269,19 @@ Partial Public Class CRTData
                                 If nStartIndex >= 0 Then
                                     nMemberIndex = nStartIndex
                                 End If
-                                ' Each price is divided by nMemberRTData, the full member count
-                                ' including excluded YieldCurveSpot members and members without
-                                ' bars. Volume is summed, not averaged. Example: three included
-                                ' members closing 10, 20 and 30 give 20.
-                                aryOpen(nCurrentIndex) = aryOpen(nCurrentIndex) + aryMemberOpen(nMemberIndex) / nMemberRTData
-                                aryHigh(nCurrentIndex) = aryHigh(nCurrentIndex) + aryMemberHigh(nMemberIndex) / nMemberRTData
-                                aryLow(nCurrentIndex) = aryLow(nCurrentIndex) + aryMemberLow(nMemberIndex) / nMemberRTData
-                                aryClose(nCurrentIndex) = aryClose(nCurrentIndex) + aryMemberClose(nMemberIndex) / nMemberRTData
+                                ' Each price is divided by nMembersWithBars, the count of included
+                                ' members that have bars. Volume is summed, not averaged. Example:
+                                ' three included members closing 10, 20 and 30 give 20.
+                                aryOpen(nCurrentIndex) = aryOpen(nCurrentIndex) + aryMemberOpen(nMemberIndex) / nMembersWithBars
+                                aryHigh(nCurrentIndex) = aryHigh(nCurrentIndex) + aryMemberHigh(nMemberIndex) / nMembersWithBars
+                                aryLow(nCurrentIndex) = aryLow(nCurrentIndex) + aryMemberLow(nMemberIndex) / nMembersWithBars
+                                aryClose(nCurrentIndex) = aryClose(nCurrentIndex) + aryMemberClose(nMemberIndex) / nMembersWithBars
                                 aryVolume(nCurrentIndex) = aryVolume(nCurrentIndex) + aryMemberVolume(nMemberIndex)
                             Next
                         End If
 
-                        ' Real-time open and previous close are averaged with the same divisor,
-                        ' even for members that contributed no bars.
+                        ' Real-time open and previous close are averaged over every included
+                        ' member, also those that contributed no bars.
                         mfFieldOpen = mfFieldOpen + oRTData.GetRTFieldDouble(enuField.enuFieldOpen) / nMemberRTData
                         mfFieldPrevClose = mfFieldPrevClose + oRTData.GetRTFieldDouble(enuField.enuFieldPrevClose) / nMemberRTData
                     End If
