@@ -322,14 +322,11 @@ HandleError:
             On Error GoTo HandleError
 
             If mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse mbPairTrader Then
-                Dim nPCIndex As Integer
                 For Each oDependent As CRTData In mcolRTData.Values
-                    ' Periods marked Calculated are skipped; the spread is outdated as soon as any
-                    ' dependent says so.
-                    If maryPCS(nPCIndex).oPeriod.Calculated = False Then
-                        If oDependent.DataOutdated Then
-                            Return True
-                        End If
+                    ' Each dependent skips its own Calculated periods; the spread is outdated as
+                    ' soon as any dependent says so.
+                    If oDependent.DataOutdated Then
+                        Return True
                     End If
                 Next
                 Return False
