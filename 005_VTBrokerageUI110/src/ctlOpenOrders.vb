@@ -595,7 +595,7 @@ Friend Class ctlOpenOrders
         CGrid.LoadGrid(oINI, tdbOpenOrdersLegs, anLegWidths)
 
         moGridOpenOrders = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
-        moGridOrderLegs = New CGrid(tdbOpenOrders, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
+        moGridOrderLegs = New CGrid(tdbOpenOrdersLegs, CGrid.enuMultiSelect.enuMultiSelectExtended, True)
 
         moGridOpenOrders.PageOneRow = True
         moGridOrderLegs.PageOneRow = True

@@ -108,4 +108,20 @@ Public Class PortfolioWindowTests
         oForm.Shutdown()
     End Sub
 
+    ''' <summary>The Open Orders page: the orders grid and the legs grid each take the extended row
+    ''' selection that the page sets up for them.</summary>
+    <Fact>
+    Public Sub OpenOrdersAndTheirLegsTakeExtendedRowSelection()
+        NewBrokerageDB()
+        Dim oForm As New frmBrokerManager
+        oForm.Initialize(True, False, False, False, MadeObject(Of IBrokerClient).Make("Broker", "Paper", "PaperBased", True), MadeObject(Of ITradePlanManager).Make(), MadeObject(Of IOTUtility).Make(), 0)
+        oForm.Show()
+        Application.DoEvents()
+
+        Assert.Equal(MultiSelectEnum.Extended, Grid(oForm, "tdbOpenOrders").MultiSelect)
+        Assert.Equal(MultiSelectEnum.Extended, Grid(oForm, "tdbOpenOrdersLegs").MultiSelect)
+        Assert.Equal("", ErrorLog())
+        oForm.Shutdown()
+    End Sub
+
 End Class
