@@ -1614,6 +1614,8 @@ NextColumn:
 
             If mfWidth > 0 And mfHeight > 0 And mfGridWidth > 0 And mfGridHeight > 0 Then
 
+                moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
+
                 If (mnNumColumns > 0) Then
                     If (mbGroupView) Then
                         DrawRow(1, 0, True, False, fX, fY, 0)
@@ -1652,7 +1654,6 @@ NextColumn:
 
                 End If
 
-                moPicture.Line(enuLineFlags.BF, fX, fY, fX + mfWidth, fY + mfHeight, mlBackColor)
                 moPicture.Line(enuLineFlags.B, fX, fY, fX + mfGridWidth, fY + mfGridHeight, &HFF000000)
             End If
 

@@ -90,6 +90,22 @@ Public Class ControlTests
     End Sub
 
     ''' <summary>
+    ''' The grid's background, a filled box over the whole 200 x 100 control at (10, 20), goes down
+    ''' first: the header and row cells, each filled and drawn after it, stay on top of it.
+    ''' </summary>
+    <Fact>
+    Public Sub AGridFillsItsBackgroundBeforeItDrawsItsCells()
+        Dim oGrid As CControlGrid = QuoteGrid()
+
+        CType(oGrid, IOTGraph).Draw(0, 0, 0, 0, 0, 0)
+
+        Dim nBackground As Integer = moPicture.Lines.FindIndex(Function(t) t.nFlags = enuLineFlags.BF AndAlso t.fX1 = 10 AndAlso t.fY1 = 20 AndAlso t.fX2 = 210 AndAlso t.fY2 = 120)
+        Dim nFirstCell As Integer = moPicture.Lines.FindIndex(Function(t) t.nFlags = enuLineFlags.BF AndAlso t.fX2 - t.fX1 < 200)
+        Assert.Equal(0, nBackground)
+        Assert.True(nFirstCell > nBackground)
+    End Sub
+
+    ''' <summary>
     ''' (160, 60) lies in the second column (from x 102) and, under the header, in the second row:
     ''' record 1; (30, 25) in the first column's header.
     ''' </summary>
