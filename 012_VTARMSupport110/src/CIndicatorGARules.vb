@@ -131,8 +131,8 @@ Public Class CIndicatorGARules
             afShortEntryFilter(i) = Math.Max(afLongFilter(i), afShortFilter(i))
          Next
 
-         oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afLongFilter, ArrLineColor(0), ArrLineColor(0), ArrLineWidth(0), afLongEntryFilter, afShortEntryFilter)
-         oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afShortFilter, ArrLineColor(1), ArrLineColor(1), ArrLineWidth(1), afLongEntryFilter, afShortEntryFilter)
+         oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afLongFilter, ArrLineColor(0), ArrLineStyle(0), ArrLineWidth(0), afLongEntryFilter, afShortEntryFilter)
+         oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afShortFilter, ArrLineColor(1), ArrLineStyle(1), ArrLineWidth(1), afLongEntryFilter, afShortEntryFilter)
 
          oPlot.PlotFullScaleAuto(afLongEntryFilter, afShortEntryFilter)
 

@@ -136,8 +136,8 @@ Public Class CIndicatorNNScore
                 afShortMean(i) = 100
             Next i
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afLongIndicator, Me.ArrLineColor(0), Me.ArrLineColor(0), Me.ArrLineWidth(0), afLongMean, afShortMean)        ' For line1 and 2, color and style are switched.
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afShortIndicator, Me.ArrLineColor(1), Me.ArrLineColor(1), Me.ArrLineWidth(1), afLongMean, afShortMean)
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afLongIndicator, Me.ArrLineColor(0), Me.ArrLineStyle(0), Me.ArrLineWidth(0), afLongMean, afShortMean)
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afShortIndicator, Me.ArrLineColor(1), Me.ArrLineStyle(1), Me.ArrLineWidth(1), afLongMean, afShortMean)
 
             ' Set a fixed scale for the indicator, used to align the intersept with the top line.
             oPlot.PlotFullScaleAuto(afLongMean, afShortMean)

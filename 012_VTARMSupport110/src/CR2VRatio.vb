@@ -54,7 +54,7 @@ Public Class CR2VRatio
                 Exit Sub
             End If
 
-            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, UpperArray, Me.ArrLineColor(0), CType(Me.ArrLineColor(0), ZenveLor.enuLineStyle), Me.ArrLineWidth(0), LowerArray, UpperArray)
+            oPlot.PlotFullIndicator(0, oDP.NumRec - 1, UpperArray, Me.ArrLineColor(0), Me.ArrLineStyle(0), Me.ArrLineWidth(0), LowerArray, UpperArray)
             ' Both scale bounds come from the same series, because the long and short outputs are
             ' one array.
             oPlot.PlotFullScaleAuto(LowerArray, UpperArray)
