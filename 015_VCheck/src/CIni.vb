@@ -2188,10 +2188,9 @@ retry:
 			' Dropping a linked table removes only the link; the source data stays.
 			dbDest.Execute("DROP TABLE LinkedTable")
 
-			bRetVal = True
-
 		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+			bRetVal = False
 		End Try
 
 		Return bRetVal

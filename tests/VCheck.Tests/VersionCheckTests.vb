@@ -240,4 +240,30 @@ Public Class VersionCheckTests
             oListener.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' CIni's copy of a section from another settings database, linked for the copy: a section the
+    ''' source holds is copied and reported so; a section it lacks copies nothing and is reported as
+    ''' a failure.
+    ''' </summary>
+    <Fact>
+    Public Sub CopyFromAnotherDatabaseReportsASectionThatCopiesNothing()
+        Dim sSource As String = Path.Combine(msDir, "Database", "Source.otd")
+        Dim sDest As String = Path.Combine(msDir, "Database", "Dest.otd")
+        Using oSource As New VelnoMex.CIni(sSource)
+            oSource.SaveData("Colors", "Back", "Blue")
+        End Using
+        Using oDest As New VelnoMex.CIni(sDest)
+        End Using
+        Dim oDB As DAO.Database = New DAO.DBEngine().OpenDatabase(sDest)
+        Try
+            Assert.True(New VelnoMex.CIni().CopyTableDataFromExternalDB(oDB, "Ini", sSource, "Colors"))
+            Assert.False(New VelnoMex.CIni().CopyTableDataFromExternalDB(oDB, "Ini", sSource, "Fonts"))
+        Finally
+            oDB.Close()
+        End Try
+        Using oDest As New VelnoMex.CIni(sDest)
+            Assert.Equal("Blue", oDest.LoadData("Colors", "Back", ""))
+        End Using
+    End Sub
 End Class
