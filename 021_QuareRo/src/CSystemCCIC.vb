@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor.modOTError
 
 ''' <summary>
-''' Marks SELL when the CCI crosses back up through -100 and BUY when it crosses back down through
+''' Marks BUY when the CCI crosses back up through -100 and SELL when it crosses back down through
 ''' 100, each only when that side is armed.
 ''' </summary>
 Public Class CSystemCCIC
@@ -235,7 +235,7 @@ PROC_EXIT:
                 ' Inclusive test: a previous value exactly at fLevel1 counts as below it, so a
                 ' move from -100 to -99 is a crossing.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lRec, fLevel1, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lRec, fLevel1, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
                 lLastSig = C_LASTPEAK_TOP
                 bArmTop = False
@@ -246,10 +246,10 @@ PROC_EXIT:
                   fPrev >= flevel2 And _
                   afData(lRec) < flevel2) Then
 
-                ' BUY also sets bTopSig, so either signal blocks both signal branches on the next
+                ' SELL also sets bTopSig, so either signal blocks both signal branches on the next
                 ' bar.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lRec, flevel2, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lRec, flevel2, ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
 
                 lLastSig = C_LASTPEAK_BOTTOM
                 bArmBottom = False

@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor.modOTError
 
 ''' <summary>
-''' Averages three CCI lines with fixed periods 8, 13 and 21, and marks SELL and BUY at turns beyond
+''' Averages three CCI lines with fixed periods 8, 13 and 21, and marks BUY and SELL at turns beyond
 ''' a symmetric zone of minus and plus mafParamValue(0).
 ''' </summary>
 Public Class CSystemCCIFP
@@ -268,19 +268,19 @@ PROC_EXIT:
         fPrev = afAvg(lLastSig)
 
         For lLastSig = lStartRec + 1 To lEndRec
-            ' Armed top, previous value below fLevel1 and now rising gives SELL, then the bottom
+            ' Armed top, previous value below fLevel1 and now rising gives BUY, then the bottom
             ' side is armed instead.
             If (Not bBottomSig And bArmTop And fPrev < fLevel1 And afAvg(lLastSig) > fPrev) Then
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_TOP
                 bArmTop = False
                 bArmBottom = True
             ElseIf (Not bBottomSig And bArmBottom And fPrev > fLevel2 And afAvg(lLastSig) < fPrev) Then
-                ' Sets bTopSig as the SELL branch does, so any signal blocks both signal branches
+                ' Sets bTopSig as the BUY branch does, so any signal blocks both signal branches
                 ' on the next bar.
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afAvg(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_BOTTOM
                 bArmTop = True
                 bArmBottom = False

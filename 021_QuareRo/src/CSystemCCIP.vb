@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor.modOTError
 
 ''' <summary>
-''' Marks SELL and BUY at turns of a single CCI beyond fixed levels of -100 and 100. The CCI period
+''' Marks BUY and SELL at turns of a single CCI beyond fixed levels of -100 and 100. The CCI period
 ''' comes from mafParamValue(0).
 ''' </summary>
 Public Class CSystemCCIP
@@ -179,8 +179,8 @@ PROC_EXIT:
     End Sub 'RunSignals 
 
     ''' <summary>
-    ''' Unlike CCIFP, crossing down through lLevel1 arms the bottom side, and crossing up through
-    ''' lLevel2 arms the top side.
+    ''' As in CCIFP, crossing down through lLevel1 arms the top side, which buys on a turn up below
+    ''' it, and crossing up through lLevel2 arms the bottom side, which sells on a turn down above it.
     ''' </summary>
     Private Shared Sub GenerateSignalsCCIP(ByVal lStartRec As Int32, _
                                            ByVal lEndRec As Int32, _
@@ -223,7 +223,7 @@ PROC_EXIT:
         For lLastSig = lStartRec + 1 To lEndRec
             lCond1 = 0
             lCond2 = 0
-            ' bBottomSig is still set on the bar after a SELL, so a second SELL cannot fire then.
+            ' bBottomSig is still set on the bar after a BUY, so a second BUY cannot fire then.
             If Not (bBottomSig) Then
                 If (bArmTop) Then
                     If (fPrev < lLevel1) Then
@@ -236,7 +236,7 @@ PROC_EXIT:
 
             If Not (bTopSig) Then
                 If (bArmBottom) Then
-                    ' BUY test: armed bottom, previous value above lLevel2 and now falling sets
+                    ' SELL test: armed bottom, previous value above lLevel2 and now falling sets
                     ' lCond2 to 2.
                     If (fPrev > lLevel2) Then
                         If (afDest(lLastSig) < fPrev) Then
@@ -249,15 +249,15 @@ PROC_EXIT:
             'if top signal fired...
             If (lCond1 And bArmTop) Then
                 bTopSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_TOP
                 bArmTop = False
                 bArmBottom = True
             ElseIf (lCond2 And bArmBottom) Then
                 ' Sets bBottomSig directly, and the block at the end clears it in this same pass,
-                ' so a BUY imposes no hold-off on the next bar.
+                ' so a SELL imposes no hold-off on the next bar.
                 bBottomSig = True
-                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsLong, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
+                oSignals.AddSignalToPlot(ZenveLor.enuSignals.enuSignalsShort, lLastSig, afDest(lLastSig), ZenveLor.enuPCDChartZone.enuChartZoneSystemPlot)
                 lLastPeak = C_LASTPEAK_BOTTOM
                 bArmBottom = False
                 bArmTop = True
@@ -267,11 +267,11 @@ PROC_EXIT:
                 If (fPrev > lLevel1 And afDest(lLastSig) < lLevel1) Then
                     If lLastPeak = C_LASTPEAK_TOP Then
                         lLastPeak = C_LASTPEAK_NEITHER
-                        bArmBottom = True
+                        bArmTop = True
                         bInitialArm = False
                     ElseIf bInitialArm Then
                         lLastPeak = C_LASTPEAK_NEITHER
-                        bArmBottom = True
+                        bArmTop = True
                         bInitialArm = False
                     End If
                 End If
@@ -279,17 +279,17 @@ PROC_EXIT:
                 If (fPrev < lLevel2 And afDest(lLastSig) > lLevel2) Then
                     If lLastPeak = C_LASTPEAK_BOTTOM Then
                         lLastPeak = C_LASTPEAK_NEITHER
-                        bArmTop = True
+                        bArmBottom = True
                         bInitialArm = False
                     ElseIf bInitialArm Then
                         lLastPeak = C_LASTPEAK_NEITHER
-                        bArmTop = True
+                        bArmBottom = True
                         bInitialArm = False
                     End If
                 End If
             End If
 
-            ' Turns a SELL's bTopSig into bBottomSig for the next bar only.
+            ' Turns a BUY's bTopSig into bBottomSig for the next bar only.
             If (bTopSig) Then
                 bBottomSig = True
                 bTopSig = False

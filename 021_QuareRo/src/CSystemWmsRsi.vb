@@ -108,11 +108,12 @@ Dim lPeriod As Integer
     If bPlot = True Then
         '--- Set up the scale lines for the chart to plot. These are the same
         '    levels that we use as the ceiling and floor in creating our signals.
-        afScaleVals(0) = fMaxBull * -1
-        ' Negating again restores the level as entered. The Single is turned into its label text.
-        asScaleTexts(0) = fMaxBull * -1
-        afScaleVals(1) = fMaxBear * -1
-        asScaleTexts(1) = fMaxBear * -1
+        afScaleVals(0) = 100 + fMaxBull
+        ' Adding 100 puts the level on the plotted %R plus 100: -20 stands at 80. The Single is
+        ' turned into its label text.
+        asScaleTexts(0) = 100 + fMaxBull
+        afScaleVals(1) = 100 + fMaxBear
+        asScaleTexts(1) = 100 + fMaxBear
         ' lX is reused as an offset from lStartRec for where the line starts, since its loop value
         ' is no longer needed.
         lX = GetStartIndex(afWR)
@@ -218,9 +219,9 @@ Dim lPeriod As Integer
     If bPlot = True Then
         '--- Set up the scale lines for the chart to plot.
         afScaleVals(0) = -80
-        asScaleTexts(0) = "-20"
+        asScaleTexts(0) = "-80"
         afScaleVals(1) = -20
-        asScaleTexts(1) = "-80"
+        asScaleTexts(1) = "-20"
         oPlot.PlotFullScaleCustom(2, afScaleVals, asScaleTexts, afWR, afWR, False, oPlot.Palette(enuPCDPalette.enuPalScale))
         ' Drawing starts at the first bar the signal loop reads, lStartRec + lPeriod - 1.
         oPlot.PlotFullIndicator(lStartRec + lPeriod - 1, lEndRec, afWR, manLineColor(0), manLineStyle(0), manLineWidth(0), afWR, afWR)

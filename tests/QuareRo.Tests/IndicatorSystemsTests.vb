@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.IO
 Imports Xunit
 Imports ZenveLor
@@ -42,6 +43,49 @@ Public Class IndicatorSystemsTests
         Dim oDP As CMadeSeries = CMadeSeries.FromCloses(100, 100, 100, 120, 120, 120, 132, 132)
 
         Assert.Equal(New String() {"Short 7"}, SystemsTests.RunSystem(oSystem, oDP, CreateIndicators()))
+    End Sub
+
+    ''' <summary>
+    ''' Closes stay at 100 over bars 0-43, rise to 112 on bar 47, fall to 88 on bar 54 and rise
+    ''' again. The 5-bar CCI leaps from 0 to 167 on bar 44 and turns down above 100 on bar 45 (143),
+    ''' falls back below 100 on bar 48 (62) and below -100 on bar 50 (-151), turns up below it on bar
+    ''' 51 (-124) and climbs back above -100 on bar 53 (-95). The mean of the 8, 13 and 21-bar CCIs
+    ''' turns down from 467 on bar 45 and up from -166 on bar 53. Every CCI system sells on the high
+    ''' side and buys on the low side: the peak systems at the turns, the crossover at the crossings
+    ''' back.
+    ''' </summary>
+    <Theory>
+    <InlineData("CCIP", 5, "Short 45, Long 51")>
+    <InlineData("CCIFP", 100, "Short 45, Long 53")>
+    <InlineData("CCIC", 5, "Short 48, Long 53")>
+    Public Sub ACciSystemSellsOnTheHighSideAndBuysOnTheLowSide(ByVal sShortName As String, ByVal fParameter As Single, ByVal sSignals As String)
+        Dim oSystem As CSystemBase = SystemsTests.CreateSystem(sShortName)
+        oSystem.ParameterValue(0) = fParameter
+        Dim afClose As New List(Of Single)
+        For i As Integer = 0 To 43
+            afClose.Add(100)
+        Next
+        afClose.AddRange(New Single() {102, 105, 109, 112, 111, 108, 103, 97, 92, 89, 88, 90, 93, 95})
+
+        Assert.Equal(sSignals, String.Join(", ", SystemsTests.RunSystem(oSystem, CMadeSeries.FromCloses(afClose.ToArray()), CreateIndicators())))
+    End Sub
+
+    ''' <summary>
+    ''' Each scale line of a Williams %R pane is labelled with the value it stands at. The crossover
+    ''' system draws fixed lines at -80 and -20 on the raw %R; the peak system draws %R plus 100, so
+    ''' its levels 30 and 80 (%R -30 and -80) stand at 70 and 20.
+    ''' </summary>
+    <Theory>
+    <InlineData("WLRC", 20, 80, "-80=-80, -20=-20")>
+    <InlineData("WLRP", 30, 80, "70=70, 20=20")>
+    Public Sub AWilliamsRScaleLineIsLabelledWithItsValue(ByVal sShortName As String, ByVal fBullLevel As Single, ByVal fBearLevel As Single, ByVal sLines As String)
+        Dim oSystem As CSystemBase = SystemsTests.CreateSystem(sShortName)
+        oSystem.ParameterValue(1) = fBullLevel
+        oSystem.ParameterValue(2) = fBearLevel
+        Dim oPlot As New CScalePlot
+        oSystem.CreatePlot(CMadeSeries.FromCloses(10, 12, 11, 13, 12, 14, 13, 15, 14, 16, 15, 17, 16, 18, 17, 19, 18, 20, 19, 21), New CSignalRecorder, CreateIndicators(), oPlot)
+
+        Assert.Equal(sLines, String.Join(", ", oPlot.Lines))
     End Sub
 
 End Class
