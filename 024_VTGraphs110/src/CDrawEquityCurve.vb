@@ -210,6 +210,7 @@ Public Class CDrawEquityCurve
         Dim nEndRecord As Integer
         Dim fValues() As Single
         Dim nScale As Integer
+        Dim oCalc As CCalculationsBase
 
 
         DoSelection = -1
@@ -248,11 +249,18 @@ Public Class CDrawEquityCurve
 
         For nMethodLoop = 0 To mnNumMethods - 1
 
-            ' In summary mode every method is tested. Otherwise only mnMethod is tested. The first
-            ' method in index order that is within tolerance wins.
+            ' In summary mode every drawn method is tested. Otherwise only mnMethod is tested. The
+            ' first method in index order that is within tolerance wins.
             If (nMethodLoop = mnMethod) Or (mnMethod = mnNumMethods) Then
 
-                fValues = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationEquityCurve, CType(-1, enuTerm), New Single() {nMethodLoop}).ArraySingleData(1)
+                oCalc = moDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationEquityCurve, CType(-1, enuTerm), New Single() {nMethodLoop})
+
+                ' A method that DrawCurve does not draw (hidden, or unchosen in summary mode)
+                ' cannot be selected.
+                If oCalc.BooleanValue(0) = False Then Continue For
+                If (mnMethod = mnNumMethods) And (oCalc.BooleanValue(1) = False) Then Continue For
+
+                fValues = oCalc.ArraySingleData(1)
 
                 ' The value array may be shorter than NumRec, so that method is skipped rather
                 ' than indexed out of range.

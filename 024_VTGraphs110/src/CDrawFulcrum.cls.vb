@@ -441,9 +441,9 @@ Public Class CDrawFulcrum
 			moPCD.LineWidth = moSettings.lLineWidth
 			
 			' Band offsets are measured at the bar of the activation date, or at the end bar when
-			' that date is not found. The same offset applies at both ends, so bands run parallel
-			' to the line. Example: Y1 100 and Y2 110 with 2 points give bands from 102 to 112 and
-			' from 98 to 108.
+			' that date is not found. An ATR or points offset is the same at both ends, so those
+			' bands run parallel to the line; a percent offset is taken of each end's price.
+			' Example: Y1 100 and Y2 110 with 2 points give bands from 102 to 112 and from 98 to 108.
 			nIndex = moDP.FindRecordByDate(mdDateActivated)
 			If nIndex < 0 Then
 				nIndex = nLastRec
@@ -1183,12 +1183,13 @@ Public Class CDrawFulcrum
 		End If
 		
 		Select Case nUnit
-			' ATR and percent read the bar before nCalcRec, and points are used as given. Example:
-			' 1.5 ATR with an ATR of 2 is 3, so a TrdLmtBuy level on entry 100 is 103 and
-			' TrdLmtSell is 97. 2 percent of a previous close of 50 is 1. The offset is held as
-			' Single.
+			' ATR reads the bar before nCalcRec, and points are used as given. Percent is taken of
+			' dEntry, the line price that every caller here passes with a prior-fill direction, as
+			' CalculateOffset measures a dragged band. Example: 1.5 ATR with an ATR of 2 is 3, so a
+			' TrdLmtBuy level on entry 100 is 103 and TrdLmtSell is 97. 2 percent of a line price of
+			' 50 is 1. The offset is held as Single.
 			Case IOrder.enuOffsetUnit.enuOffsetUnitATR : fTempOffset = dOffset * oDP.ATREx((nCalcRec - 1), nATRPeriods)
-			Case IOrder.enuOffsetUnit.enuOffsetUnitPercent : fTempOffset = (dOffset / 100) * oDP.Close(nCalcRec - 1)
+			Case IOrder.enuOffsetUnit.enuOffsetUnitPercent : fTempOffset = (dOffset / 100) * dEntry
 			Case IOrder.enuOffsetUnit.enuOffsetUnitPoints : fTempOffset = dOffset
 			' Price units make the offset the level itself and skip the direction step below.
 			Case IOrder.enuOffsetUnit.enuOffsetVirtualLevel, IOrder.enuOffsetUnit.enuOffsetUnitNone : dLevel = dOffset

@@ -989,10 +989,10 @@ Public Class CDrawRegressionChannel
         If nStartRec = nEndRec Then Exit Sub
 
         If nStartRec >= moDP.NumRec Then
-            nStartRec = moDP.NumRec
+            nStartRec = moDP.NumRec - 1
         End If
         If nEndRec >= moDP.NumRec Then
-            nEndRec = moDP.NumRec
+            nEndRec = moDP.NumRec - 1
         End If
         ' When the end record comes before the start record, the range collapses to the start
         ' record alone. nNumRecs is then 1, the denominator is 0 and the slope is 0.

@@ -75,8 +75,8 @@ Public Class CDrawSettingsEllipse
     End Function
 
     ''' <summary>
-    ''' Setting True also switches the graph type to grEllipseArc. Setting False leaves the graph
-    ''' type unchanged.
+    ''' Setting True also switches the graph type to grEllipseArc, and setting False switches it
+    ''' back to grEllipse.
     ''' </summary>
     Public Property Arc As Boolean
         Get
@@ -96,6 +96,8 @@ Public Class CDrawSettingsEllipse
             mbArc = value
             If mbArc Then
                 mnGraphType = enuGraphType.enuGraphTypeArc
+            Else
+                mnGraphType = enuGraphType.enuGraphTypeEllipse
             End If
         End Set
     End Property

@@ -94,11 +94,13 @@ Public Class CDrawSettingsRectangle
             End Try
         End Get
         Set(value As Boolean)
-            ' Only setting True changes the graph type. Setting False leaves mnGraphType as it
-            ' was, so an earlier in-range type then fails CheckGraphType.
+            ' Setting True switches the graph type to the in-range type, and setting False back to
+            ' the rectangle, so CheckGraphType holds either way.
             mbInRange = value
             If mbInRange Then
                 mnGraphType = enuGraphType.enuGraphTypeInsideRange
+            Else
+                mnGraphType = enuGraphType.enuGraphTypeRectangle
             End If
 
         End Set

@@ -243,6 +243,46 @@ Public Class DrawingTests
         Assert.Equal(aafDragged, Drawn(NewChart(oDP, oCopy)))
     End Sub
 
+    ''' <summary>
+    ''' A fulcrum's band in percent is drawn where it was dragged: on a flat line at 20 (the close
+    ''' before the last bar is 29) the upper band dragged to 25 is 25 percent of the line, so the
+    ''' bands stand at 25 and 15.
+    ''' </summary>
+    <Fact>
+    Public Sub FulcrumPercentBandIsDrawnWhereItWasDragged()
+        Dim oFulcrum As New CDrawFulcrum
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oFulcrum)
+        oChart.Place(oFulcrum, 2, 20, 2, 20)
+        oFulcrum.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushionActive, True)
+        oFulcrum.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushionUnit, IOrder.enuOffsetUnit.enuOffsetUnitPercent)
+        oFulcrum.SetProperties(enuFulcrumProp.enuLinePropFulcrumCushion, 10)
+        Dim fBand As Single = Drawn(oChart)(1)(1)
+
+        oChart.Place(oFulcrum, 10, fBand, 10, 25)
+
+        Assert.Equal(New Single()() {New Single() {2, 20, 20, 20}, New Single() {2, 25, 20, 25}, New Single() {2, 15, 20, 15}}, Drawn(oChart))
+    End Sub
+
+    ''' <summary>
+    ''' An ellipse made an arc and then a plain ellipse again takes the ellipse defaults the user
+    ''' saved on the chart, as the settings dialog saves them, when it is put on the chart.
+    ''' </summary>
+    <Fact>
+    Public Sub EllipseSetBackFromArcTakesTheEllipseDefaults()
+        Dim oSaved As New CDrawEllipse
+        Dim oChart As CMadeChart = NewChart(RisingBars(), oSaved)
+        oChart.Place(oSaved, 2, 10, 6, 14)
+        oSaved.SetProperties(enuTrendlineProp.enuLinePropColor, ColorTranslator.ToOle(Color.Red))
+        oChart.SetDefaultSettings(oSaved.Type, oSaved.GetSettings())
+
+        Dim oEllipse As New CDrawEllipse
+        oEllipse.Arc = True
+        oEllipse.Arc = False
+        oChart.AddGraph(oEllipse, enuPCDChartZone.enuChartZonePricePlot)
+
+        Assert.Equal(ColorTranslator.ToOle(Color.Red), CInt(oEllipse.GetProperties(enuTrendlineProp.enuLinePropColor)))
+    End Sub
+
     <Fact>
     Public Sub SineWaveIsDeletedByAPressOnIt()
         Dim oWave As New CDrawSineWave
