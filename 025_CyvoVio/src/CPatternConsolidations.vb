@@ -898,8 +898,11 @@ Public Class CPatternConsolidations
                 Or fRMPHeight > mfMaxRightConsolidationHeight Or fRMPHeight < mfMinRightConsolidationHeight _
                 Or fDY > mnMaxConsolidationWidth Or fDY < mnMinConsolidationWidth Then Exit While
 
-            If Not (((oLITL.DataSelection Xor oEBTL.DataSelection) = CTrendline.enuDataSelection.High And mnFindReversals <> CTrendline.enuExtendStop.StopAtBreak) _
-                OrElse ((oLITL.DataSelection Xor oEBTL.DataSelection) = CTrendline.enuDataSelection.Low And mnFindReversals <> CTrendline.enuExtendStop.StopAtBounce)) Then Exit While
+            ' The break type is judged by oRMPTL, the line at the pattern's right end, as
+            ' AngleDescriptor codes it: the LI line (Xor Low) is a break, the EB line (Xor High) a
+            ' reversal.
+            If Not (((oLITL.DataSelection Xor oRMPTL.DataSelection) = CTrendline.enuDataSelection.High And mnFindReversals <> CTrendline.enuExtendStop.StopAtBreak) _
+                OrElse ((oLITL.DataSelection Xor oRMPTL.DataSelection) = CTrendline.enuDataSelection.Low And mnFindReversals <> CTrendline.enuExtendStop.StopAtBounce)) Then Exit While
             If nOldStartRec <> -1 Then
                 If (fAnchorHeight - fRecent) * nDataSign > 0 Then Exit While
             End If

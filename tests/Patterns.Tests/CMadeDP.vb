@@ -159,7 +159,7 @@ Public Class CMadeDP
 
     Public Overrides ReadOnly Property Periodicity() As enuPeriodicity
         Get
-            Throw New NotImplementedException()
+            Return enuPeriodicity.enuPeriodDaily
         End Get
     End Property
 
@@ -350,9 +350,21 @@ Public Class CMadeDP
         Throw New NotImplementedException()
     End Function
 
+    ''' <summary>
+    ''' The point-and-figure columns are the ones worked out for the test; the pivot points are
+    ''' the program's own zigzag calculation, made, set up and calculated on these bars as the
+    ''' program's data provider makes it.
+    ''' </summary>
     Public Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
-        If nType <> enuDPCalculationType.enuDPCalculationTypePointAndFigure Then Throw New NotImplementedException()
-        Return PointAndFigure
+        If nType = enuDPCalculationType.enuDPCalculationTypePointAndFigure Then Return PointAndFigure
+        If nType <> enuDPCalculationType.enuDPCalculationTypePivotPoints Then Throw New NotImplementedException()
+        Dim oPivots As CCalculationsBase = New VTIndi110.CCalc_DPZigZags
+        oPivots.Term = nTerm
+        For nParam As Integer = 0 To oPivots.NumParameters - 1
+            oPivots.ParameterValue(nParam) = afParam(nParam)
+        Next
+        oPivots.Calculate(Me, 0)
+        Return oPivots
     End Function
 
     Public Overrides Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal dTickSize As Double, ByVal oTimeframe As IPeriod, ByVal oTradePeriod As INSTradePeriodPC, ByVal oDPMgr As IOTDPMgr, ByVal oCOTCmdtyData As CCOTCommodityDataBase, ByVal oSeasonalityData As CSeasonalityBase, ByVal bSetTradePeriodDP As Boolean)
@@ -382,8 +394,8 @@ Public Class CMadeDP
         End Get
     End Property
 
+    ''' <summary>The bars never change, so there is nothing to bring up to date.</summary>
     Public Overrides Sub UpdateCalculations(ByVal lStartRec As Integer)
-        Throw New NotImplementedException()
     End Sub
 
     Public Overrides Sub SetArrTBO(ByRef alTBO() As Integer)

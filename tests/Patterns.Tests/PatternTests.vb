@@ -229,4 +229,46 @@ Public Class PatternTests
         Assert.Equal("Triple Bottom", tTriple.sDescription)
     End Sub
 
+    ''' <summary>
+    ''' Closes stand at 150, climb to 195 (bar 18) and fall 2.5 a bar to 100 (bar 56); four
+    ''' times they rise to 112 in three bars and sink back to 100 in nine, and the fourth time they
+    ''' fall on to 84. Bars open at the close before and reach half a point past both. The range
+    ''' of 99.5 to 112.5 after the fall from 195 breaks on its lower side, the side the fall came
+    ''' to: a rectangle that breaks, not one that reverses. The pattern's default break type finds
+    ''' breaks only, and a search for bounces only finds none.
+    ''' </summary>
+    <Theory>
+    <InlineData(CyvoVio.CTrendline.enuExtendStop.StopAtBreak, 1)>
+    <InlineData(CyvoVio.CTrendline.enuExtendStop.StopAtBounce, 0)>
+    Public Sub ConsolidationIsFoundByItsBreakType(ByVal nBreakType As CyvoVio.CTrendline.enuExtendStop, ByVal nFound As Integer)
+        Dim afClose As New List(Of Single)(Enumerable.Repeat(150.0F, 10))
+        For k As Integer = 1 To 9
+            afClose.Add(150 + 5 * k)
+        Next
+        For k As Integer = 1 To 38
+            afClose.Add(195 - 2.5F * k)
+        Next
+        For k As Integer = 1 To 4
+            afClose.AddRange({104, 108, 112, 111, 110, 109, 108, 107, 106, 104, 102, 100})
+        Next
+        afClose.AddRange({96, 92, 88, 84})
+        Dim afOHLC As New List(Of Single)
+        For k As Integer = 0 To afClose.Count - 1
+            Dim fOpen As Single = afClose(Math.Max(k - 1, 0))
+            afOHLC.AddRange({fOpen, Math.Max(fOpen, afClose(k)) + 0.5F, Math.Min(fOpen, afClose(k)) - 0.5F, afClose(k)})
+        Next
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+
+        Dim oPattern As CPatternBase = CreateObject("CyvoVio.CPatternConsolidations")
+        oPattern.ParameterValue(CyvoVio.CPatternConsolidations.enuPARMS.enuParmBreakType) = nBreakType
+        Dim atResults() As CPatternBase.TypePatternResult = If(oPattern.FindPatterns(oDP, New VTIndi110.CIndicatorLib, Nothing, 0, oDP.NumRec - 1), {})
+
+        Assert.Equal(nFound, atResults.Length)
+        If nFound = 0 Then Return
+        Assert.Equal(New Date(2020, 1, 19), atResults(0).dStartDate)
+        Assert.Equal(CPatternBase.enuSignalSign.enuShort, atResults(0).nDirection)
+        Assert.StartsWith("S-ZZPM-C-", atResults(0).sPatternKey)
+        Assert.Equal("Rectangle", atResults(0).sDescription)
+    End Sub
+
 End Class
