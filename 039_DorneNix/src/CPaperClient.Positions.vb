@@ -183,7 +183,6 @@ Partial Public Class CPaperClient
                             Else
                                 oPosition.CurrentPL += CalcStocksOpenPL(oPosition.AggregateQuantity, dPrice)
                             End If
-                            oPosition.CurrentPL = 0
                             UpdateOpenPosition(oPosition, CNotificationManager.enuPositionEvent.enuPositionUpdatedPL)
                         End If
                     End If

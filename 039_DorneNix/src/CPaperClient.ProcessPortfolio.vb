@@ -220,11 +220,11 @@ Partial Public Class CPaperClient
             oOrder.Commission = oAccount.Commissions.CalculateCommissions(oProfitData, oPosition.SymbolType, fOrderQuantity, dFillPrice, True)
             oPosition.CurrentCommission += oOrder.Commission
 
-            ' P/L is recalculated before the fill is recorded as a transaction, so that
-            ' calculation does not yet include this fill.
-            CalculatePositionsPL(oDP, nRec, dFillPrice)
-
             oPosition.AddTransaction(oOrder.OrderNumber, oOrder.ExecutionDate, oOrder.OrderAction, oOrder.OrderType, oOrder.MultiLeg, fOrderQuantity, dFillPrice, oOrder.Commission, 0, dInvestment - oOrder.Commission)
+
+            ' P/L is recalculated after the fill is recorded as a transaction, so that it counts
+            ' the fill's cost as well as its quantity.
+            CalculatePositionsPL(oDP, nRec, dFillPrice)
 
             ' The position is closed only when the quantities net to exactly zero. Realized
             ' P/L is then the sum of every transaction amount, and each amount already has its

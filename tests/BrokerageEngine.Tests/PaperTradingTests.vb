@@ -89,6 +89,39 @@ Public Class PaperTradingTests
         Assert.Equal(105.0, oPosition.Positions(0).EntryPrice)
     End Sub
 
+    ''' <summary>
+    ''' After the price rose 3, 100 more bought at once and then 50 sold at once: the position's
+    ''' profit and loss stays its gain so far, the first 100 shares up 3.
+    ''' </summary>
+    <Fact>
+    Public Sub AddingToAndSellingPartOfAHeldLongKeepsItsProfitAndLoss()
+        Dim oMarket As New CMadeMarket(Date.Today, True)
+        oMarket.AddStock("ACME", 20, 21, 22)
+        Dim oClient As IBrokerClient = ConnectedPaperBroker(NewBrokerageDB(), oMarket)
+        OpenAccount(oClient, "Practice")
+        PlaceBuy(oClient, "ACME")
+        Dim oPosition As IPosition = oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)
+        Assert.Equal(100.0F, oPosition.AggregateQuantity)
+        Dim dEntry As Double = oPosition.EntryPrice
+
+        oMarket.DataManager.Tick("ACME", CSng(dEntry + 3), Now.AddMinutes(1))
+        PlaceBuy(oClient, "ACME")
+        oPosition = oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)
+        Assert.Equal(200.0F, oPosition.AggregateQuantity)
+        Assert.Equal(300.0, oPosition.CurrentPL, 6)
+
+        Dim oDetails As New CTypePlaceOrderDetails With {.sSymbol = "ACME", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily,
+            .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuSell, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC,
+            .sOrderRoute = "Default", .fQuantity = 50, .sAccountName = "Practice"}
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(oDetails, sToken, Nothing), sToken)
+
+        oPosition = oClient.OpenPositionCollection.Position("Practice", "ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Positions(0)
+        Assert.Equal(150.0F, oPosition.AggregateQuantity)
+        Assert.Equal(300.0, oPosition.CurrentPL, 6)
+        Assert.Equal("", ErrorLog())
+    End Sub
+
     ''' <summary>Resetting the only account reopens it with 50,000 and nothing held.</summary>
     <Fact>
     Public Sub ResettingTheOnlyAccountReopensIt()
