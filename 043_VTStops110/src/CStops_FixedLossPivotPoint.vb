@@ -119,7 +119,7 @@ Public Class CStops_FixedLossPivotPoint
             '----------------------------------------------------------------------
             '	DON'T TRY TO WORK WITHOUT ALL PARAMS
             '----------------------------------------------------------------------
-            If mafParamValue(1) <= 0 Then
+            If oDP.NumRec <= 0 Then
                 Exit Sub
             ElseIf mafParamValue(1) <= 0 AndAlso mnUnit = enuPriceUnit.enuPriceUnitATR Then
                 Exit Sub

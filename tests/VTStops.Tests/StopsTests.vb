@@ -127,6 +127,31 @@ Public Class StopsTests
         Assert.Equal(enuStops.enuStopProfitTrail, tExit.nSigExit)
     End Sub
 
+    ''' <summary>
+    ''' Long at 97 on bar 16. The medium term's pivots take 7 bars on each side: the low of 90 on bar
+    ''' 7 is the last low pivot known on bar 15, so a cushion of 1 point puts the stop at 89, and bar
+    ''' 19 is the first low at or under it. The ATR period (parameter 1) is no part of a stop in
+    ''' points, so at 0 it changes nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub APivotPointStopInPointsExitsUnderTheLastLowPivotWhateverTheATRPeriod()
+        Dim afLow() As Single = {100, 99, 98, 97, 96, 95, 94, 90, 95, 95.5, 96, 96.5, 97, 97.5, 98, 98, 96, 95, 92, 88.5, 91}
+        Dim aafBars(afLow.Length - 1)() As Single
+        For i As Integer = 0 To afLow.Length - 1
+            aafBars(i) = Bar(afLow(i) + 1, afLow(i) + 2, afLow(i), afLow(i) + 1)
+        Next
+        Dim oDP As New CMadeDP(aafBars)
+
+        For Each fATRPeriod As Single In {14, 0}
+            Dim tExit As INSStops.TypeExitInfo = RunStop(CreateStop("CStops_FixedLossPivotPoint", enuPriceUnit.enuPriceUnitPoints, 1, fATRPeriod), oDP, True, 16, 97, 20)
+
+            Assert.True(tExit.bActive)
+            Assert.Equal(89.0F, tExit.fCurrentLossLevel, 3)
+            Assert.Equal(19, tExit.nExitBar)
+            Assert.Equal(enuStops.enuStopLossPivot, tExit.nSigExit)
+        Next
+    End Sub
+
     <Fact>
     Public Sub AnNBarStopExitsNBarsAfterEntry()
         Dim oDP As New CMadeSeries(Bar(100, 101, 99, 100), Bar(100, 101, 99, 100), Bar(100, 101, 99, 100), Bar(100, 101, 99, 100),
