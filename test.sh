@@ -10,7 +10,9 @@ TESTS=$(grep -oE 'tests\\[A-Za-z.]+\\[A-Za-z.]+\.Tests\.vbproj' VelmeVik.sln | s
 # A process killed by a signal or timed out runs its assembly once more: Mono's finalizer met a double
 # free in libgdiplus deleting a font (rarely, during IxvoNix's run or after its last test), and its crash
 # dump then waited for ever (a SIGTERM does not end it; the KILL 30 s later does).
-MONO_IOMAP=all MONO_ENV_OPTIONS=--debug xvfb-run -a -n $((100 + RANDOM % 800)) bash -c '
+# -noreset: by default Xvfb resets when its last client leaves, and an assembly whose process started
+# during that reset could not open the display (all its tests then failed at once).
+MONO_IOMAP=all MONO_ENV_OPTIONS=--debug xvfb-run -a -n $((100 + RANDOM % 800)) -s "-screen 0 1280x1024x24 -noreset" bash -c '
 FAILED=0
 for TEST in "${@:2}"; do
     for TRY in 1 2; do
