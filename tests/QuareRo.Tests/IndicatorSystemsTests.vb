@@ -82,10 +82,12 @@ Public Class IndicatorSystemsTests
         Dim oSystem As CSystemBase = SystemsTests.CreateSystem(sShortName)
         oSystem.ParameterValue(1) = fBullLevel
         oSystem.ParameterValue(2) = fBearLevel
-        Dim oPlot As New CScalePlot
+        Dim oPlot As New CRecordingPlot
         oSystem.CreatePlot(CMadeSeries.FromCloses(10, 12, 11, 13, 12, 14, 13, 15, 14, 16, 15, 17, 16, 18, 17, 19, 18, 20, 19, 21), New CSignalRecorder, CreateIndicators(), oPlot)
 
-        Assert.Equal(sLines, String.Join(", ", oPlot.Lines))
+        Dim aoScale() As Object = oPlot.Calls.Single(Function(c) CStr(c(0)) = "ScaleCustom")
+        Dim afValues() As Single = CType(aoScale(2), Single()), asText() As String = CType(aoScale(3), String())
+        Assert.Equal(sLines, String.Join(", ", Enumerable.Range(0, CShort(aoScale(1))).Select(Function(i) afValues(i) & "=" & asText(i))))
     End Sub
 
 End Class

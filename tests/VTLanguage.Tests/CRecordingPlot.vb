@@ -1,6 +1,6 @@
 ''' <summary>
-''' A chart plot that keeps the lines it is asked to draw (kind, records, values, colour), so a test
-''' sees what the script language sends to the chart.
+''' A chart plot that keeps the lines and scales it is asked to draw (kind, records, values, colour),
+''' so a test sees what the script language or a system sends to the chart.
 ''' </summary>
 Public Class CRecordingPlot
     Inherits CSystemPlotBase
@@ -44,6 +44,7 @@ Public Class CRecordingPlot
         Calls.Add({"ScaleAuto", afScaleMinValue, afScaleMaxValue})
     End Sub
     Public Overrides Sub PlotFullScaleCustom(ByVal nNumTicks As Short, ByRef afValues() As Single, ByRef asText() As String, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single, ByVal bDefaultLabels As Boolean, ByVal lScaleColor As Integer)
+        Calls.Add({"ScaleCustom", nNumTicks, afValues, asText})
     End Sub
     Public Overrides Sub PlotFullSignals(ByVal oSignals As CSignalsExBase, ByRef afScaleMinValue() As Single, ByRef afScaleMaxValue() As Single)
     End Sub
