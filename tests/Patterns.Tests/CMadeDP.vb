@@ -1,20 +1,28 @@
 Imports ZenveLor
 
 ''' <summary>
-''' A made price series for the pattern tests: bars given by the test, one trading day apart,
-''' and the point-and-figure columns and average true range of the series as worked out by hand
-''' for the test. The program's data provider is not built yet; members the patterns do not read throw.
+''' A made daily series of one NYSE symbol, "MADE": bars given by the test, one calendar day apart
+''' from 1 January 2020 (or on the dates the test gives), its trade periods from the exchange's
+''' calendar, the point-and-figure columns and average true range of the series as worked out by
+''' hand for the test, and its pivot points as the program's data series works them out. Members
+''' the plug-ins under test do not read throw.
 ''' </summary>
 Public Class CMadeDP
     Inherits COTDPBase
 
     Private ReadOnly mafOpen(), mafHigh(), mafLow(), mafClose(), mafVolume() As Single
-    Private ReadOnly madDate() As Date
+    Private madDate() As Date
     Private ReadOnly manTBO() As Integer
     Public PointAndFigure As CCalculationsBase
     Public AverageTrueRange As Single
 
     ''' <summary>Bars as rows of open, high, low and close.</summary>
+    ''' <summary>Bars on the given dates, each at its close (open, high and low alike).</summary>
+    Public Sub New(ByVal adDate() As Date, ByVal afClose() As Single)
+        Me.New(afClose.Select(Function(f) New Single() {f, f, f, f}).ToArray())
+        madDate = adDate
+    End Sub
+
     Public Sub New(ByVal aafOHLC()() As Single)
         Dim n As Integer = aafOHLC.Length
         ReDim mafOpen(n - 1), mafHigh(n - 1), mafLow(n - 1), mafClose(n - 1), mafVolume(n - 1), madDate(n - 1), manTBO(n - 1)
@@ -135,19 +143,19 @@ Public Class CMadeDP
 
     Public Overrides ReadOnly Property Symbol() As String
         Get
-            Throw New NotImplementedException()
+            Return "MADE"
         End Get
     End Property
 
     Public Overrides ReadOnly Property Country() As String
         Get
-            Throw New NotImplementedException()
+            Return "US"
         End Get
     End Property
 
     Public Overrides ReadOnly Property Exchange() As String
         Get
-            Throw New NotImplementedException()
+            Return "NYSE"
         End Get
     End Property
 
@@ -165,7 +173,7 @@ Public Class CMadeDP
 
     Public Overrides ReadOnly Property Compression() As Short
         Get
-            Throw New NotImplementedException()
+            Return 1
         End Get
     End Property
 
@@ -350,18 +358,13 @@ Public Class CMadeDP
         Throw New NotImplementedException()
     End Function
 
-    ''' <summary>
-    ''' The point-and-figure columns are the ones worked out for the test; the pivot points are
-    ''' the program's own zigzag calculation, made, set up and calculated on these bars as the
-    ''' program's data provider makes it.
-    ''' </summary>
     Public Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
         If nType = enuDPCalculationType.enuDPCalculationTypePointAndFigure Then Return PointAndFigure
         If nType <> enuDPCalculationType.enuDPCalculationTypePivotPoints Then Throw New NotImplementedException()
-        Dim oPivots As CCalculationsBase = New VTIndi110.CCalc_DPZigZags
-        oPivots.Term = nTerm
-        For nParam As Integer = 0 To oPivots.NumParameters - 1
-            oPivots.ParameterValue(nParam) = afParam(nParam)
+        ' As 084's CDP: 090's zigzag calculation of the term, with the caller's parameters.
+        Dim oPivots As New VTIndi110.CCalc_DPZigZags With {.Term = nTerm}
+        For i As Integer = 0 To oPivots.NumParameters - 1
+            oPivots.ParameterValue(i) = afParam(i)
         Next
         oPivots.Calculate(Me, 0)
         Return oPivots
@@ -390,11 +393,11 @@ Public Class CMadeDP
 
     Public Overrides ReadOnly Property TradePeriodPC() As INSTradePeriodPC
         Get
-            Throw New NotImplementedException()
+            Return VelnoMex.modUtilityMain.goTradePeriodMgr.GetReference("", "US", "NYSE", enuPeriodicity.enuPeriodDaily, 1)
         End Get
     End Property
 
-    ''' <summary>The bars never change, so there is nothing to bring up to date.</summary>
+    ''' <summary>The bars never change, so neither does a calculation.</summary>
     Public Overrides Sub UpdateCalculations(ByVal lStartRec As Integer)
     End Sub
 
