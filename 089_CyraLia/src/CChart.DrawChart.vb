@@ -138,7 +138,9 @@ Partial Public Class CChart
 						' 2 and 4 pass; 3 fails.
 						If (4 Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
 					ElseIf (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodDaily) Then
-						If (mnFIBAREAWIDTHPX Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
+						' Daily bars fit a month through its 22 trading days (as CPeriod orders a
+						' month): compressions 1, 2, 11 and 22 pass; 3 fails.
+						If (22 Mod CType(oLowerDP, CNSDPBase).Compression) Then Return False
 					Else
 						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodMinutes) Then Return False
 						If (CType(oLowerDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodHours) And (CType(oLowerDP, CNSDPBase).Compression > 1) Then Return False

@@ -113,5 +113,24 @@ Public Class ChartTests
         Assert.Equal("", LoggedErrors())
     End Sub
 
+    <Fact>
+    Public Sub AMonthlyChartTakesTheDailyCompressionThatFitsAMonthAsItsLowerTimeframe()
+        ' Timeframes daily, 11 days and monthly. A month of 22 trading days takes 11-day bars, the
+        ' next lower timeframe of a monthly chart: with the zoom locked, 100 monthly records show
+        ' as many 11-day bars as fit (two or so a month), not the 21 or so a month of daily bars.
+        NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1), New CPeriod(enuPeriodicity.enuPeriodDaily, 11), New CPeriod(enuPeriodicity.enuPeriodMonthly, 1))
+        Dim oData As CRTData = VTProcess110.modMain.goDataServer.GetReference("IBM", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+        Dim oDP As IOTDP = oData.DPObject(enuPeriodicity.enuPeriodMonthly, 1)
+        Assert.True(oDP IsNot Nothing, ErrorLog())
+        Dim tSym As New tSymbol With {.sSymbol = "IBM", .sDisplaySymbol = "IBM", .sCountry = "US", .sExchange = "NASDAQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
+        Dim oChart As New CChart
+        oChart.Initialize(oData, oDP, Nothing, tSym, tSym, enuPeriodicity.enuPeriodMonthly, 1)
+        oChart.MultiTimeFrame = -1
+        oChart.LockZoom = True
+        oChart.NumRec = 100
+        Assert.InRange(oChart.NumRec, 30, 100)
+        oChart.Terminate()
+        Assert.Equal("", LoggedErrors())
+    End Sub
 
 End Class
