@@ -1061,7 +1061,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		Dim nWidenBy As Single
 
 		Dim nIndex As Integer = -1
-		If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily OrElse oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
+		If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily AndAlso oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
 			Exit Sub
 		End If
 		' Only pairs of curves are handled.
@@ -1093,7 +1093,7 @@ Public NotInheritable Class CCalc_OptionP_LCurves
 		' Only the first failed day is handled.
 		For i As Integer = 0 To nCurve1.Length - 1
 			If nCurve1(i) = -1 OrElse nCurve2(i) = -1 Then
-				If nCurve1(i) = -1 AndAlso nCurve1(i) = -1 AndAlso i > 1 Then
+				If nCurve1(i) = -1 AndAlso nCurve2(i) = -1 AndAlso i > 1 Then
 					nIndex = i
 					fDiff1 = (nCurve2(nIndex - 1) - nCurve2(nIndex - 2) - nCurve1(nIndex - 1) + nCurve1(nIndex - 2))
 					If fDiff1 <> 0 Then
