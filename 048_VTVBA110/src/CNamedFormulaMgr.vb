@@ -534,7 +534,7 @@ Public Class CNamedFormulaMgr
             Dim nInstance As Integer = 1
             Dim sNewName As String
 
-            Dim sFilePath As String = "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuNamedFormulas, "") & "\{0}.txt"
+            Dim sFilePath As String = AppPath() & "\VBA" & CIDE.GetScriptDirectory(enumVBAScriptType.enuNamedFormulas, "") & "\{0}.txt"
 
             ' Numbering starts at 2. For "Rsi" the first try is "Rsi2", then "Rsi3" and so on,
             ' until the name is neither in the collection nor present as a file.

@@ -184,10 +184,9 @@ Public Class frmSaveAs
         Dim sNativeInfo As String = String.Empty
         Try
             If PassesValidation() Then
-                ' BinarySearch only finds a name reliably if the list passed to Initialize is
-                ' already sorted case-insensitively. Any match, whatever its case, counts as an
+                ' The used names may come in any order. Any match, whatever its case, counts as an
                 ' overwrite.
-                IsOverriding = Me.masUsedNames.BinarySearch(txtSaveAs.Text, New CaseInsensitiveComparer) >= 0
+                IsOverriding = Me.masUsedNames.Cast(Of String).Any(Function(sName) String.Compare(sName, txtSaveAs.Text, True) = 0)
                 ' The event is raised before DialogResult is set, so handlers run while the dialog
                 ' is still open. Setting DialogResult then closes a modally shown form.
                 RaiseEvent SaveButtonClick(Me.SelectedName, Me.IsOverriding)
@@ -223,8 +222,8 @@ Public Class frmSaveAs
         Try
             ' This truncates pasted or assigned text, which KeyPress can't block. Initialize
             ' assigns the default name, so MaxNameLength must be set first or the default name is
-            ' cut. If MaxNameLength is left at 0, the text is cleared.
-            If txtSaveAs.Text.Length > mnMaxNameLength Then
+            ' cut. A MaxNameLength left at 0, as the callers leave it, sets no limit.
+            If mnMaxNameLength > 0 AndAlso txtSaveAs.Text.Length > mnMaxNameLength Then
                 txtSaveAs.Text = txtSaveAs.Text.Substring(0, mnMaxNameLength)
             End If
 
@@ -240,7 +239,7 @@ Public Class frmSaveAs
             ' Typed characters are refused once the limit is reached. For example, with a limit of
             ' 30 and 30 characters already entered, further characters beep unless text is selected;
             ' control keys such as Backspace still work.
-            If txtSaveAs.Text.Length >= mnMaxNameLength AndAlso txtSaveAs.SelectionLength = 0 AndAlso Not Char.IsControl(e.KeyChar) Then
+            If mnMaxNameLength > 0 AndAlso txtSaveAs.Text.Length >= mnMaxNameLength AndAlso txtSaveAs.SelectionLength = 0 AndAlso Not Char.IsControl(e.KeyChar) Then
                 e.Handled = True
                 Beep()
             End If
