@@ -134,9 +134,10 @@ Public Class CPatternCupHandle
 
     ''' <summary>
     ''' Scans each candidate form bar j, then each left lip i behind it. It appends a pattern for
-    ''' every cup that passes the lip, rim and centre tests and then breaks out of a handle. Because
-    ''' atResults is passed ByVal, the ReDim in AddPattern replaces only the local array, so found
-    ''' patterns reach the caller only through the return value.
+    ''' the first cup that passes the lip, rim and centre tests and then breaks out of a handle,
+    ''' and goes on with the form bar after that breakout. Because atResults is passed ByVal, the
+    ''' ReDim in AddPattern replaces only the local array, so found patterns reach the caller only
+    ''' through the return value.
     ''' </summary>
     Public Overrides Function FindPatterns(ByVal oDP As CNSDPBase, ByVal oIndicatorLib As CIndicatorLibBase, ByVal atResults() As TypePatternResult, ByVal nStartRec As Integer, ByVal nEndRec As Integer) As TypePatternResult()
         Dim sProcName As String = "FindPatterns"
@@ -241,8 +242,10 @@ Public Class CPatternCupHandle
                                             If (lTempNumRec - j) >= CInt(Me.ParameterValue(3)) Then
                                                 Call AddPattern(atResults, lNumAdded, dStartDates(i), dStartDates(j), dStartDates(lTempNumRec), enuSignalSign.enuLong, lNumRec, lUpperHeight)
                                                 ' Moving j to the breakout bar makes the outer scan
-                                                ' continue after it once the inner loops finish.
+                                                ' continue after it; the lip and handle scans of
+                                                ' this form bar end here.
                                                 j = lTempNumRec
+                                                GoTo NextFormBar
                                             Else
                                                 ' ELSE, IT'S IMMEDIATELY OUT - SO KICK IT OFF THE LIST
                                                 If Math.Min(afOpen(lTempNumRec), afClose(lTempNumRec)) > Math.Min(afOpen(j), afClose(j)) Then
@@ -262,6 +265,7 @@ Public Class CPatternCupHandle
                     Next
                 End If
 
+NextFormBar:
             Next
 
             If atResults Is Nothing Then

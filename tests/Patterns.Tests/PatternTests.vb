@@ -188,6 +188,38 @@ Public Class PatternTests
     End Sub
 
     ''' <summary>
+    ''' Midpoints stand at 12.5 (bars 0 to 4), round down to 10 at bar 15 and up to 12.03 at bar 24
+    ''' (10 + 2.5 ((k - 15) / 10)^2). Bar 25 closes at 12.7, above the bottom's band, level with
+    ''' the left lip at bar 7; bars 26 and 27 dip to a handle and bar 28 breaks out of it. Bars 29
+    ''' and 30 dip again before bar 31 rises: one cup of 18 bars, formed at bar 25 and ended at bar
+    ''' 28, and no second pattern formed at the breakout bar.
+    ''' </summary>
+    <Fact>
+    Public Sub CupAndHandleIsFoundOnceUpToItsBreakout()
+        Dim afOHLC As New List(Of Single)
+        For k As Integer = 0 To 24
+            Dim fMid As Single = CSng(If(k < 5, 12.5, 10 + 2.5 * ((k - 15) / 10) ^ 2))
+            Dim fHalf As Single = CSng(If(k < 15, 0.2, -0.2))
+            afOHLC.AddRange({fMid + fHalf, fMid + 0.3F, fMid - 0.3F, fMid - fHalf})
+        Next
+        Dim afBodies() As Single = {12.3, 12.7, 12, 11.6, 11.6, 12, 12.2, 12.9, 12.1, 11.7, 11.7, 12.1, 12.3, 13.2, 13.2, 13.6}
+        For k As Integer = 0 To afBodies.Length - 1 Step 2
+            afOHLC.AddRange({afBodies(k), Math.Max(afBodies(k), afBodies(k + 1)) + 0.1F, Math.Min(afBodies(k), afBodies(k + 1)) - 0.1F, afBodies(k + 1)})
+        Next
+        Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
+        oDP.AverageTrueRange = 1
+
+        Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternCupHandle")
+        Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, Nothing, Nothing, 0, oDP.NumRec - 1)
+
+        Assert.Single(atResults)
+        Assert.Equal(New Date(2020, 1, 8), atResults(0).dStartDate)
+        Assert.Equal(New Date(2020, 1, 26), atResults(0).dFormDate)
+        Assert.Equal(New Date(2020, 1, 29), atResults(0).dEndDate)
+        Assert.Equal(18, atResults(0).afMeasurements(0))
+    End Sub
+
+    ''' <summary>
     ''' Closes stand at 90, swing twice to 105 and back, climb to 130 (bar 35) and fall 2.5 a bar to
     ''' 50 (bar 67); twice they rise to 62 in three bars and sink back to 50 in nine (bars 79 and
     ''' 91), and then climb through 62 (bar 95). Bars open at the close before and reach half a
