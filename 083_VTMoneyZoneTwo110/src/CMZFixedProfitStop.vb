@@ -67,7 +67,7 @@ Public Class CMZFixedProfitStop
             End If
 
             ' Set the initial profit level.
-            tExitInfo.fCurrentProfitLevel = tExitInfo.fCurrentProfitLevel
+            tExitInfo.fNextProfitLevel = tExitInfo.fCurrentProfitLevel
             ' Set last record.
             nLastRec = oDP.NumRec - 1
             ' The scan never runs past the exit bar already in tExitInfo, so this stop can only
