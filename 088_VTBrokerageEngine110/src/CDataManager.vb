@@ -612,12 +612,14 @@ Public Class CDataManager
 
         sKey = Me.Key(sSymbol, sCountry, sExchange, nSymbolType)
         ' One data object is kept per key. Repeated calls do not add a second reference or repeat
-        ' the field interests.
+        ' the field interests. Nothing is kept when the signal watch has no data object.
         If Not mcolDataObjects.ContainsKey(sKey) Then
             oRTData = moSignalWatch.GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, Me, Me)
-            oRTData.AddFieldInterest(enuField.enuFieldTradeTime)
-            oRTData.AddFieldInterest(enuField.enuFieldLast)
-            mcolDataObjects.Add(sKey, oRTData)
+            If Not oRTData Is Nothing Then
+                oRTData.AddFieldInterest(enuField.enuFieldTradeTime)
+                oRTData.AddFieldInterest(enuField.enuFieldLast)
+                mcolDataObjects.Add(sKey, oRTData)
+            End If
         End If
     End Sub
 

@@ -75,7 +75,7 @@ Friend Partial Class CLabControl
         oCommissions.CommissionFunds = 0
         oCommissions.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
         oCommissions.CommissionFutures = 2
-        oCommissions.CommissionTypeFunds = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
+        oCommissions.CommissionTypeFutures = ZenveLor.enuCalculationMethod.enuCalculationMethodNet
         oCommissions.CommissionReferenceFutures = enuCommissionReference.enuShareContract
         oCommissions.CommissionOptionsPerContract = 0.05
         oCommissions.CommissionOptionsPerTrade = 0

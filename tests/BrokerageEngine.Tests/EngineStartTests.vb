@@ -7,10 +7,11 @@ Imports VTBrokerageEngine110
 Public Class EngineStartTests
 
     ''' <summary>The engine started as the launcher starts it (goBrokerManager).</summary>
-    Friend Shared Function StartedEngine() As IBrokerManager
+    Friend Shared Function StartedEngine(Optional ByVal oDataReference As Func(Of Object(), Object) = Nothing) As IBrokerManager
         NewBrokerageDB().Close()
         goProcess = MadeObject(Of IOTProcessStatus).Make()
         Dim oSignalWatch As IOTSignalWatch = MadeObject(Of IOTSignalWatch).Make("Mode", enuMode.REAL_MODE, "Periodicity", enuPeriodicity.enuPeriodDaily, "Compression", 1S,
+            "GetDataReferenceEx", oDataReference,
             "MainWindowDetails", New Func(Of Object(), Object)(Function(a)
                                                                    a(0) = MadeObject(Of IWindowInfo).Make("Handle", 0)
                                                                    Return Nothing
@@ -49,6 +50,19 @@ Public Class EngineStartTests
         Assert.Equal("2016 PR3D", CStr(oDB.OpenRecordset("Select [Number] From [Version]").Fields("Number").Value))
         oDB.Close()
         Assert.Equal("", ErrorLog())
+    End Sub
+
+    ''' <summary>A listener's symbol that the signal watch has no data object for (no feed or file holds it) keeps none, and the symbols registered after it get theirs.</summary>
+    <Fact>
+    Public Sub ASymbolWithoutDataDoesNotStopTheSymbolsRegisteredAfterIt()
+        Dim oData As IDataManager = StartedEngine(Function(a) If(CStr(a(0)) = "BOLT", MadeObject(Of IOTRTData).Make("Symbol", "BOLT"), Nothing)).DataManager
+        Dim oListener As IOTDataNotify = MadeObject(Of IOTDataNotify).Make("Name", "Alerts")
+        oData.AddNotify(oListener)
+
+        oData.Notify("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, oListener)
+        oData.Notify("BOLT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, oListener)
+        Assert.False(oData.ContainsDataObject("ACME", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Assert.True(oData.ContainsDataObject("BOLT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
     End Sub
 
     ''' <summary>At the end, as at the start, the engine removes the trade plans' script folder (what compiling a block's rules left).</summary>
