@@ -961,7 +961,7 @@ Imports VelnoMex.CStrategyBlockUtils
                     Exit Sub
                 End If
 
-                kboutput = oARM2KB.FetchRecord(asSystem(nSys), afParam, cSysSig, enuTerm.enuTermMedium, nCommodity, mtStocks.atKBLookup(mtStocks.nIndex), kbkey)
+                kboutput = oARM2KB.FetchRecord(asSystem(nSys), afParam, cSysSig, enuTerm.enuTermMedium, nCommodity, tCannedSettings.atKBLookup(tCannedSettings.nIndex), kbkey)
                 If kboutput IsNot Nothing Then
 
                     'For now, trust the model with the highest hit ratio. We should evaluate the qualty, necessity,

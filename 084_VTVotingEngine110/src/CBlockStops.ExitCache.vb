@@ -209,14 +209,14 @@ Partial Public Class CBlockStops
                     atExit = mtReEntryExecution.afDefParam
                 End If
                 ' The stop text reaches the dialog only as the start of this re-entry text. With
-                ' re-entry off, the dialog receives an empty string.
+                ' re-entry off, the dialog receives the entry text alone.
                 sExitParamText = sStopParamText & _
                        "Parameters (re-entry):" & Constants.vbNewLine & _
                        "Max Reentry".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(0), String) & Constants.vbNewLine & _
                        "Max Loss".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(1), String) & Constants.vbNewLine & _
                        "Time Limit".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(2), String) & Constants.vbNewLine
             End If
-            frm = New FrmSystemAssistant(sName, Nothing, sUniqueID, "", "", sExitParamText, "", False, enuSystemClass.enuSystemClassOscillator)
+            frm = New FrmSystemAssistant(sName, Nothing, sUniqueID, "", "", sEntryParamText & sExitParamText, "", False, enuSystemClass.enuSystemClassOscillator)
             frm.ShowDialog()
 
         Catch Exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFn)

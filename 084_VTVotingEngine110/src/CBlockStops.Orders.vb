@@ -177,9 +177,9 @@ Partial Public Class CBlockStops : Inherits CStrategyBlockBase : Implements ISer
         'total profit % gross/net for each leg separately
         oProfit1.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP1.ProfitData, (oOrder.aoOrderTradePlan(0).fCommissions + oOrder.aoOrderTradePlan(2).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuLong, enuSigSign.enuShort), enuSigSign), _
                             oOrder.nEntryRec, oOrder.aoOrderTradePlan(0).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(2).fPrice)
-        ' Each leg's commissions are its entry plus exit plan commissions. Both legs pass the
-        ' order's own direction sign.
-        oProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, (oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuLong, enuSigSign.enuShort), enuSigSign), _
+        ' Each leg's commissions are its entry plus exit plan commissions. The second leg passes
+        ' the opposite of the order's direction, the side its entry plan takes.
+        oProfit2.Calculate(anTBO, nNumBarsPerYear, oDP.PairDP2.ProfitData, (oOrder.aoOrderTradePlan(1).fCommissions + oOrder.aoOrderTradePlan(3).fCommissions), CType(IIf(oOrder.bLong, enuSigSign.enuShort, enuSigSign.enuLong), enuSigSign), _
                             oOrder.nEntryRec, oOrder.aoOrderTradePlan(1).fPrice, oOrder.nExitRec, oOrder.aoOrderTradePlan(3).fPrice)
 
         'calculate capital invested during the order

@@ -410,8 +410,8 @@ Partial Public Class CBlockTradePlans
                 oMemory = New MemoryStream(abytStream)
                 oReader = New BinaryReader(oMemory)
 
-                'Get the 2007 PR3D Trade Plan to convert from...
-                oPlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3D")
+                'Get the 2007 PR3A Trade Plan to convert from...
+                oPlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3A")
 
                 'Create a new template since we had saved a trade plan in the past
                 oTemplate = moTradePlanMgr.EmptyTemplate()

@@ -624,13 +624,13 @@ Public Class CSignalWithStops
                 Exit Sub
             End If
 
+            ConvertSettings(tSettings, mtSettings)
+
             If Not moDP Is Nothing And mbRealSignal Then
                 mfX1 = ConvertDateToTBO(mtSettings.dX1)
                 mfY1 = mtSettings.fY1
                 CalcDeviceCoords()
             End If
-
-            ConvertSettings(tSettings, mtSettings)
 
             mbRealSignal = True
 

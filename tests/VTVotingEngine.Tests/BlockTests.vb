@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports Xunit
 Imports ZenveLor
 Imports VelnoMex
@@ -45,6 +46,45 @@ Public Class BlockTests
         oConfirm.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals, Nothing, Nothing)
 
         Assert.Equal("enuSignalsLong@5", StrategyTests.Voted(oSignals))
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
+    ''' <summary>
+    ''' The Orders block "Orders" with the market-range entry, as the editor saves it: a left click
+    ''' on its vote in the chart opens its assistant, which lists the entry parameters (Bars and
+    ''' Time Limit, here at their defaults).
+    ''' </summary>
+    <Fact>
+    Public Sub OrdersAssistantShowsTheEntryParameters()
+        Call FormsTests.MadeProfile()
+        Dim sStrategy As String = Path.Combine(msDir, "Strategies", "Orders.ots")
+        Dim oIni As New CIni(sStrategy, "Orders")
+        oIni.SaveData("Execution", "EntryExecution", 3)   ' market range
+        oIni.Dispose()
+        Dim oStops As New CBlockStops
+        oStops.UniqueID = "Orders"
+        oStops.LoadSettings(sStrategy, "", "", "")
+        oStops.SaveSettings(sStrategy, False)
+        Dim oResult As CVotingResultBase = New VTDataStoreAPI110.CResultsMgr(msDir & "\Results\Made.otr", "Orders", modUtility.goDBResults).GetResult("Orders", "MADE", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
+
+        Dim sShown As String = Nothing
+        ' The assistant, built in code, bears no name.
+        WhenShown("", Sub(oForm)
+                          For Each oPanel As Control In oForm.Controls
+                              For Each oText As TextBox In oPanel.Controls.OfType(Of TextBox)()
+                                  sShown = oText.Text
+                              Next
+                          Next
+                          oForm.Close()
+                      End Sub)
+        Dim oDP As CMadeSymbol = StrategyTests.MadeStock()
+        Dim tSettings As New TypeAnalyzeSettings
+        tSettings.dBTEndDate = oDP.Date(oDP.NumRec - 1)
+        oStops.ClickVote(1, 0, "Orders", "Orders", oDP, oResult, Nothing, tSettings, Nothing, enuPeriodicity.enuPeriodDaily, 1, 5, sStrategy)
+
+        Assert.Null(moShownError)
+        Assert.Contains("Parameters (entry):", sShown)
+        Assert.Matches("Time Limit +0", sShown)
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 

@@ -48,4 +48,52 @@ Public Class BlockTradingTests
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' A long signal with stops placed on bar 3 of a chart of MADE takes the settings of one placed
+    ''' on bar 6 (as a saved signal's settings are set on it): it stands on bar 6 from then on.
+    ''' </summary>
+    <Fact>
+    Public Sub SignalWithStopsMovesToTheSettingsSetOnIt()
+        NewFolder()
+        Dim oLib As New CVotingEngineLib
+        oLib.InitError(msDir, "VotingEngine.log")
+        oLib.Initialize()
+        modSDK.InitializeStops(msDir, New SortedList)
+        Dim oDP As New CChartSymbol()
+        Dim oPlaced = Function(nBar As Integer) As CSignalWithStops
+                          Dim oNew As New CSignalWithStops
+                          oNew.Initialize(MadeObject(Of IOTPicture).Make(), Nothing, oDP)
+                          oNew.SetProperties(CSignalWithStops.enuSignalProp.enuSignal, enuSignals.enuSignalsLong)
+                          oNew.SetProperties(CSignalWithStops.enuSignalProp.enuDate1, oDP.Date(nBar))
+                          oNew.SetProperties(CSignalWithStops.enuSignalProp.enuPrice1, oDP.Low(nBar))
+                          oNew.SetProperties(CSignalWithStops.enuSignalProp.enuWidth, 1)
+                          oNew.SetProperties(CSignalWithStops.enuSignalProp.enuReal, True)
+                          oNew.Initialize(MadeObject(Of IOTPicture).Make(), Nothing, oDP)
+                          Return oNew
+                      End Function
+
+        Dim oSignal As CSignalWithStops = oPlaced(3)
+        oSignal.SetSettings(oPlaced(6).GetSettings())
+        oSignal.GetSettings()
+        Assert.Equal(oDP.Date(6), CDate(oSignal.GetProperties(CSignalWithStops.enuSignalProp.enuDate1)))
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
+    ''' <summary>Ten daily bars of MADE, its dates converted as a chart converts them: its TBOs are its bar numbers.</summary>
+    Private Class CChartSymbol
+        Inherits CMadeSymbol
+        Public Sub New()
+            MyBase.New(Enumerable.Range(0, 10).Select(Function(i) New Single() {100 + i, 101 + i, 99 + i, 100 + i}).ToArray())
+        End Sub
+        Public Overrides Function ConvertDateToTBO(ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
+            Return TBO(FindRecordByDate(dDate))
+        End Function
+        Public Overrides Function ConvertTBOToDate(ByVal lTBO As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
+            Return [Date](FindRecordByTBO(lTBO))
+        End Function
+        Public Overrides Function FindRecordByTBO(ByVal lTBO As Integer) As Integer
+            Return Array.IndexOf(ArrTBO, lTBO)
+        End Function
+    End Class
+
 End Class
