@@ -603,7 +603,7 @@ Partial Public Class CVotingSignals
                     tStats.SigType = -1
                 ElseIf (nSig And 65536) = 65536 Then
                     tStats.sig = enuSigSign.enuLong
-                    tStats.SigType = -1
+                    tStats.SigType = enuSigSign.enuLong
                 ElseIf (nSig And 131072) = 131072 Then
                     tStats.sig = enuSigSign.enuShort
                     tStats.SigType = -1

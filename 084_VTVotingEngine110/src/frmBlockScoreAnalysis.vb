@@ -191,7 +191,7 @@ Friend Class frmBlockScoreAnalysis
         InitScrolls()
 
         ' A mining network has nothing to sample, so plots can be drawn straight away.
-        If moLongNN.DataMining Then
+        If If(moLongNN, moShortNN).DataMining Then
             mbInitialized = True
         End If
     End Sub
@@ -430,16 +430,17 @@ Friend Class frmBlockScoreAnalysis
     End Function
 
     ''' <summary>
-    ''' The plot choices depend only on the long network's DataMining flag. Setting index 0 raises
-    ''' SelectedIndexChanged, which draws the first plot.
+    ''' The plot choices depend only on the DataMining flag of the long network, or of the short
+    ''' one when there is no long network. Setting index 0 raises SelectedIndexChanged, which draws
+    ''' the first plot.
     ''' </summary>
     Private Sub InitPlotList()
         cmbPlot.Items.Clear()
-        If moLongNN.DataMining = False Then
+        If If(moLongNN, moShortNN).DataMining = False Then
             cmbPlot.Items.Add(TL(RANGE))
             cmbPlot.Items.Add(TL(SENSITIVITY))
         End If
-        If moLongNN.DataMining = True Then
+        If If(moLongNN, moShortNN).DataMining = True Then
             cmbPlot.Items.Add(TL(REGRESSION))
             cmdAnalyzeAll.Enabled = False
         End If
@@ -608,7 +609,7 @@ Friend Class frmBlockScoreAnalysis
             ' Exactly one selected row is required. A mining network only redraws, with no
             ' sampling.
             If ctlAIEditor1.tdbAIEditor.SelectedRows.Count = 1 Then
-                If moLongNN.DataMining Then ShowPlot() : Exit Sub
+                If If(moLongNN, moShortNN).DataMining Then ShowPlot() : Exit Sub
                 If Not ValidateNumSamples(nNumSamples) Then Exit Sub
                 If InitSampleData(nNumSamples) Then
                     anSelected = ctlAIEditor1.GetSelection()
@@ -832,7 +833,7 @@ Friend Class frmBlockScoreAnalysis
 
                     anInputList = ctlAIEditor1.GetSelection
                     If anInputList Is Nothing OrElse anInputList.Length = 0 Then
-                        sMsg = TL(IIf(moLongNN.DataMining, "", "Post-Training Analysis was not yet run on the %1 Network." & vbCrLf) & _
+                        sMsg = TL(IIf(If(moLongNN, moShortNN).DataMining, "", "Post-Training Analysis was not yet run on the %1 Network." & vbCrLf) & _
                         "Are you sure you want to reset the Network without removing any Inputs?", IIf(mbShowLong, "Long", "Short"))
                     Else
                         nInputListCount = anInputList.Length
@@ -843,7 +844,7 @@ Friend Class frmBlockScoreAnalysis
                         If sInputList.EndsWith(", ") Then
                             sInputList = sInputList.Substring(0, sInputList.Length - 2)
                         End If
-                        sMsg = TL(IIf(moLongNN.DataMining, "", "Post-Training Analysis was not yet run on the %1 Network." & vbCrLf) & _
+                        sMsg = TL(IIf(If(moLongNN, moShortNN).DataMining, "", "Post-Training Analysis was not yet run on the %1 Network." & vbCrLf) & _
                             "Are you sure you want to reset the Network and remove the following input" & IIf(nInputListCount > 1, "s: ", ": ") & sInputList & "?", IIf(mbShowLong, "Long", "Short"))
                     End If
                 Else

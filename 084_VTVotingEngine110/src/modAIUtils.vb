@@ -1591,8 +1591,8 @@ Public Module modAIUtils
 			If afYValues(nCount) < MinY Then MinY = afYValues(nCount)
 		Next
 
-		ReDim NormX(0 To (nSize))
-		ReDim NormY(0 To (nSize))
+		ReDim NormX(0 To (nSize - 1))
+		ReDim NormY(0 To (nSize - 1))
 
 		RangeX = MaxX - MinX
 		RangeY = MaxY - MinY

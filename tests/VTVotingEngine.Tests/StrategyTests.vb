@@ -233,6 +233,41 @@ Public Class StrategyTests
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' The statistics of a vote line's signal as the analysis reads them (SignalStatistics): a
+    ''' non-tradable exit (every exit bit) that carries the order's long entry bit is a long
+    ''' signal, its direction long.
+    ''' </summary>
+    <Fact>
+    Public Sub NonTradableExitWithLongEntryIsLong()
+        NewFolder()
+        Call New CVotingEngineLib().InitError(msDir, "VotingEngine.log")
+        Dim oDP As CMadeSymbol = MadeStock()
+        Dim oSignals As New CVotingSignals("Voter", True, False, False, 0)
+        oSignals.SetVoteLine(enuPeriodicity.enuPeriodDaily, 1, oDP.NumRec, 1, {modSignals.SIG_EXIT_MASK Or modSignals.SIG_ORDER_ENTER_LONG}, {5})
+        Dim tStats As TSTATS
+        oSignals.SignalStatistics(oDP, enuPeriodicity.enuPeriodDaily, 1, oDP.Date(5), False, tStats)
+        Assert.Equal(CInt(modSignals.enuSigSign.enuLong), tStats.sig)
+        Assert.Equal(CInt(modSignals.enuSigSign.enuLong), CInt(tStats.SigType))
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
+    ''' <summary>
+    ''' The scoring block's Hurst exponent target (modAIUtils.HurstExponent, as CBlockScoring's
+    ''' training calls it) over the 11 closes after bar 0, rising in a straight line: the
+    ''' normalised curve runs from (0,0) to (1,1), length Sqrt(2), so the exponent is
+    ''' 1 - Log(Sqrt(2)) / Log(2 * 10), about 0.884.
+    ''' </summary>
+    <Fact>
+    Public Sub HurstExponentOfAStraightRise()
+        Dim aafBars(11)() As Single
+        For i As Integer = 0 To 11
+            aafBars(i) = New Single() {100 + i, 101 + i, 99 + i, 100 + i}
+        Next
+        Dim fExponent As Single = modAIUtils.HurstExponent(0, 0, New CMadeSymbol(aafBars), 11)
+        Assert.Equal(1 - Math.Log(Math.Sqrt(2)) / Math.Log(20), fExponent, 4)
+    End Sub
+
     ''' <summary>The made symbol as the Orders block reads it: one symbol, not a pair.</summary>
     Private Class COrdersSymbol
         Inherits CMadeSymbol
