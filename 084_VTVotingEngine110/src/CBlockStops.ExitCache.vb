@@ -204,13 +204,14 @@ Partial Public Class CBlockStops
             If Len(sStopParamText) > 0 Then sStopParamText &= Constants.vbNewLine
 
             'Prepare the exit parameters:
+            sExitParamText = sStopParamText
             If mtReEntryExecution.mnExecution <> enumReEntryExecution.enuNone Then
                 If Not CStrategyBlockUtils.LoadResult(oResult, oDP.Periodicity, oDP.Compression, tSettings.dBTEndDate, "ReEntry", mtReEntryExecution.msName, tSettings, atExit) Then
                     atExit = mtReEntryExecution.afDefParam
                 End If
-                ' The stop text reaches the dialog only as the start of this re-entry text. With
-                ' re-entry off, the dialog receives the entry text alone.
-                sExitParamText = sStopParamText & _
+                ' The re-entry text follows the stop text. With re-entry off, the dialog receives
+                ' the entry and stop texts alone.
+                sExitParamText &= _
                        "Parameters (re-entry):" & Constants.vbNewLine & _
                        "Max Reentry".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(0), String) & Constants.vbNewLine & _
                        "Max Loss".PadRight(nColWidth + 10, " "c) & CType(atExit.GetValue(1), String) & Constants.vbNewLine & _

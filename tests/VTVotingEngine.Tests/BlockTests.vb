@@ -52,7 +52,7 @@ Public Class BlockTests
     ''' <summary>
     ''' The Orders block "Orders" with the market-range entry, as the editor saves it: a left click
     ''' on its vote in the chart opens its assistant, which lists the entry parameters (Bars and
-    ''' Time Limit, here at their defaults).
+    ''' Time Limit, here at their defaults) and then its stops' parameters.
     ''' </summary>
     <Fact>
     Public Sub OrdersAssistantShowsTheEntryParameters()
@@ -85,6 +85,8 @@ Public Class BlockTests
         Assert.Null(moShownError)
         Assert.Contains("Parameters (entry):", sShown)
         Assert.Matches("Time Limit +0", sShown)
+        ' The stops' parameters follow, though re-entry is off.
+        Assert.Matches("Time Limit +0\s+Parameters \(", sShown)
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
 
