@@ -84,8 +84,7 @@ Public Class BlockTests
 
         Assert.Null(moShownError)
         Assert.Contains("Parameters (entry):", sShown)
-        Assert.Matches("Time Limit +0", sShown)
-        ' The stops' parameters follow, though re-entry is off.
+        ' The entry's Time Limit, then the stops' parameters, though re-entry is off.
         Assert.Matches("Time Limit +0\s+Parameters \(", sShown)
         Assert.DoesNotContain("Error", ErrorLog())
     End Sub
