@@ -280,10 +280,10 @@ Partial Public Class CBatchDownload
             InstallOptionsV2 = nSymbolType = enuSymbolType.enuSymbolTypeOptionableEquityV2
         End If
         
-        InstallHistory(sCountry, nSymbolType, bOutdated, InstallStocksIndexesFunds, InstallFunds, False)
+        CheckInstallSymbolTypeV1 = InstallHistory(sCountry, nSymbolType, bOutdated, InstallStocksIndexesFunds, InstallFunds, False)
         
         If InstallOptionsV2 Then
-            InstallHistory(sCountry, nSymbolType, bOutdated, False, False, True)
+            CheckInstallSymbolTypeV1 = InstallHistory(sCountry, nSymbolType, bOutdated, False, False, True) AndAlso CheckInstallSymbolTypeV1
         End If
         
     End Function
@@ -390,10 +390,10 @@ Partial Public Class CBatchDownload
         End If
         
         'SYMBOL TYPES
-        InstallHistory(sCountry, nSymbolType, bOutdated, InstallStocksIndexesFunds, InstallFunds, False)
+        CheckInstallSymbolTypeV2 = InstallHistory(sCountry, nSymbolType, bOutdated, InstallStocksIndexesFunds, InstallFunds, False)
         
         If InstallOptionsV2 Then
-            InstallHistory(sCountry, nSymbolType, bOutdated, False, False, True)
+            CheckInstallSymbolTypeV2 = InstallHistory(sCountry, nSymbolType, bOutdated, False, False, True) AndAlso CheckInstallSymbolTypeV2
         End If
         
     End Function

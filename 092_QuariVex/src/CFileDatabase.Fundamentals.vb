@@ -365,7 +365,7 @@ Partial Public Class CFileDatabase
                 SaveFundamentals("US", enuSymbolType.enuSymbolTypeStock, dUpdateDate, dLastUpdate, dtUSFunRows, asForcedUpdateColumn, nForceSymbolType)
                 dtUSFunRows.Dispose()
 
-                sFileName = GetFundamentalsFileName("US", enuSymbolType.enuSymbolTypeStock, dLastUpdate)
+                sFileName = GetFundamentalsFileName("US", enuSymbolType.enuSymbolTypeStock, dUpdateDate)
 
                 sQuery = String.Format("INSERT INTO [FundamentalUpdates] ([LastUpdate],[DatePosted],[FileName]) VALUES ('{0}','{1}','{2}')" _
                                             , dLastUpdate, dUpdateDate, Replace(sFileName, "'", "''"))

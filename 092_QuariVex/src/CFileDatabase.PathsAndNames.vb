@@ -496,7 +496,7 @@ Partial Public Class CFileDatabase
   '************************************************************************************
   Public Overloads Shared Function GetFileCommandsFileName(ByVal sRootPath As String, ByVal sCountry As String, _
                                                           ByVal nType As enuSymbolType, ByVal dDate As Date) As String
-    Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & SQLCMD_EXT
+    Return GetQuotesPath(sRootPath, sCountry, nType) & "\" & DateToFile(dDate) & FILECMD_EXT
   End Function
 
   Public Overloads Function GetFileCommandsFileName(ByVal sCountry As String, ByVal nType As enuSymbolType, _

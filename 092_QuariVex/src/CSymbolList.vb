@@ -8,7 +8,7 @@ Imports System.Runtime.InteropServices
 Imports ZenveLor
 Imports VTVBA110
 
-<Microsoft.VisualBasic.ComClass("50538CEA-B5D7-4E5A-BEA9-2B8A4499011C", "FDB915B0-0C69-49DD-8188-1499E3AF2216", "10955AD4-D6FD-47E3-8F45-129C174D5B9A")> Partial Public Class CSymbolList
+<Microsoft.VisualBasic.ComClass("50538CEA-B5D7-4E5A-BEA9-2B8A4499011C", "FDB915B0-0C69-49DD-8188-1499E3AF2216", "84309EA0-2721-4793-A2D0-C3C9216BED93")> Partial Public Class CSymbolList
     Implements IOmniScansList
     ''' <summary>
     ''' CSymbolList holds one named list, its settings, rules, start lists and child lists. Evaluate
@@ -2600,13 +2600,13 @@ Imports VTVBA110
                         ElseIf bOnlyThisTimeframe Then
                             Return False
                         End If
-                    Case enuTimeframeFilter.enuAllEndOfDay
+                    Case enuTimeframeFilter.enuAllIntraday
                         If oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodDaily AndAlso oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodAll Then
                             bRet = True
                         ElseIf bOnlyThisTimeframe Then
                             Return False
                         End If
-                    Case enuTimeframeFilter.enuAllIntraday
+                    Case enuTimeframeFilter.enuAllEndOfDay
                         If oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodDaily OrElse oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodAll Then
                             bRet = True
                         ElseIf bOnlyThisTimeframe Then

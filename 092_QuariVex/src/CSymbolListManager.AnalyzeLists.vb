@@ -28,7 +28,7 @@ Partial Public Class CSymbolListManager
             ' the same NOT LIKE filter would match nothing and no symbols would be added to the
             ' group.
             If oCustomGroup IsNot Nothing Then
-                sSQL = oSourceList.SQLText & " AND NOT ([FocusList].[StaticLists] LIKE '*|" & oDestList.ListID & "|*')"
+                sSQL = "(" & oSourceList.SQLText & ") AND NOT ([FocusList].[StaticLists] LIKE '*|" & oDestList.ListID & "|*')"
                 GetSymbolsDAO(goGlobals.gdbProfile, 1, sSQL, atSymbols, nNumSymbols)
                 For Each oSym As TypeSymbol In atSymbols
                     oCustomGroup.AddSymbol(New CNSSymbol(oSym.sSymbol, oSym.sCountry, oSym.sExchange, enuSymbolType.enuSymbolTypeStock))

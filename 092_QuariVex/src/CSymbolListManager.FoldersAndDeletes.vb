@@ -505,9 +505,9 @@ Partial Public Class CSymbolListManager
             For Each oFolder In Me.Folders
                 ' Only group-type lists inside negative-ID folders are deleted here.
                 If CInt(oFolder.FolderID) < 0 Then
-                    For Each oList In oFolder.Lists
+                    For Each oList In New ArrayList(oFolder.Lists)
                         If oList.ListType = IOmniScansList.enuListType.enuCustomList Then
-                            DeleteList(oList)
+                            DeleteList(oList, True)
                         End If
                     Next
                 End If

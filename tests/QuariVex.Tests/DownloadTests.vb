@@ -63,4 +63,41 @@ Public Class DownloadTests
         End Try
     End Sub
 
+    ''' <summary>A file commands file waiting in the quotes folder is found as file commands, and is not taken for the SQL commands of its day.</summary>
+    <Fact>
+    Public Sub FileCommandsFileIsFoundApartFromTheSQLCommands()
+        Dim sFile As String = modDataGlobal.goDBUpdates.GetFileName(enuFileType.enuFileCommands, "US", enuSymbolType.enuSymbolTypeStock, #3/4/2024#, False)
+        Dim atFiles() As TypeFileInfo = Nothing, nNumFiles As Integer
+        IO.File.WriteAllText(sFile, "")
+        Try
+            Assert.True(modDataGlobal.goDBUpdates.GetFileInfo(enuFileType.enuFileCommands, "US", enuSymbolType.enuSymbolTypeStock, #1/1/1970#, False, atFiles, nNumFiles))
+            Assert.Equal(1, nNumFiles)
+            Assert.False(modDataGlobal.goDBUpdates.GetFileInfo(enuFileType.enuSQLCommands, "US", enuSymbolType.enuSymbolTypeStock, #1/1/1970#, False, atFiles, nNumFiles))
+        Finally
+            IO.File.Delete(sFile)
+        End Try
+    End Sub
+
+    ''' <summary>A fundamentals update posted after the last one is recorded with the name of the file it wrote.</summary>
+    <Fact>
+    Public Sub FundamentalsUpdateIsRecordedWithTheFileItWrote()
+        Dim sServer As String = IO.Path.Combine(moFolder.Folder, "FundamentalsServer.otd")
+        IO.File.Copy(IO.Path.Combine(moFolder.Folder, "_Stocks.OTD"), sServer)
+        Dim oServer As New CADOConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sServer)
+        oServer.Open()
+        Try
+            oServer.ExecuteNonQuery("INSERT INTO [FundamentalReferences] VALUES ('MGSECT')")
+            oServer.ExecuteNonQuery("CREATE TABLE [Fundamentals] ([MGTicker] TEXT(10), [DatePosted] TEXT(30), [MGStockNumberIndustryID] TEXT(10), [MGSECT] TEXT(10))")
+            oServer.ExecuteNonQuery("INSERT INTO [Fundamentals] VALUES ('ACME', '" & CStr(#3/5/2024#) & "', '101', 'TECH')")
+
+            modDataGlobal.goDBUpdates.UpdateFundamentalsUpdateTable(#3/5/2024#, #3/4/2024#, False, oServer, New String() {}, enuSymbolType.enuSymbolTypeInvalid)
+
+            Dim sWritten As String = modDataGlobal.goDBUpdates.GetFundamentalsFileName("US", enuSymbolType.enuSymbolTypeStock, #3/5/2024#)
+            Assert.True(IO.File.Exists(sWritten))
+            Assert.Equal(sWritten, oServer.GetDataTable("SELECT [FileName] FROM [FundamentalUpdates]", "FundamentalUpdates").Rows(0)(0))
+        Finally
+            oServer.Close()
+        End Try
+    End Sub
+
 End Class

@@ -66,4 +66,45 @@ Public Class SymbolListTests
         Assert.False(IO.File.Exists(IO.Path.Combine(sPath, "Tech.TXT")))
     End Sub
 
+    ''' <summary>A scan with a daily rule is an end-of-day scan, and an intraday scan once a 5-minute rule joins it.</summary>
+    <Fact>
+    Public Sub TimeframeFilterTellsDailyRulesFromIntradayOnes()
+        Dim oList As New CSymbolList("Breakouts")
+        oList.CriteriaRules.Add(New CCriteriaRule("Close > Open"))
+        Assert.True(oList.ContainsTimeframe(enuTimeframeFilter.enuAllEndOfDay, Nothing, False))
+        Assert.False(oList.ContainsTimeframe(enuTimeframeFilter.enuAllIntraday, Nothing, False))
+        oList.CriteriaRules.Add(New CCriteriaRule("Close > High") With {.Timeframe = New VelnoMex.CPeriod(enuPeriodicity.enuPeriodMinutes, 5)})
+        Assert.True(oList.ContainsTimeframe(enuTimeframeFilter.enuAllIntraday, Nothing, False))
+        Assert.False(oList.ContainsTimeframe(enuTimeframeFilter.enuAllEndOfDay, Nothing, True))
+    End Sub
+
+    ''' <summary>Deleting the custom folders deletes their scan lists without asking, then the folders.</summary>
+    <Fact>
+    Public Sub CustomFoldersAreDeletedWithTheirListsWithoutAsking()
+        moFolder.InitializeOmniScans()
+        Dim oManager As CSymbolListManager = modPrilaVikMain.goSymbolListManager
+        Dim oFolder As New CSymbolListFolder("Made") With {.FolderID = "-7"}
+        Assert.True(oManager.AddFolderToDB(oFolder))
+        oManager.Folders.AddFolder(oFolder)
+        Assert.NotNull(oManager.AddSymbolList(oFolder, IOmniScansList.enuListType.enuCustomList, ""))
+        Assert.NotNull(oManager.AddSymbolList(oFolder, IOmniScansList.enuListType.enuCustomList, ""))
+
+        ' A question that opens is counted and closed.
+        Dim nAsked As Integer
+        Using oTimer As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oForm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
+                                            nAsked += 1
+                                            oForm.Close()
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            Assert.True(oManager.DeleteCustomFolders())
+        End Using
+
+        Assert.Equal(0, nAsked)
+        Assert.Equal(0, oFolder.Lists.Count)
+        Assert.Equal(0, CInt(oManager.DAOSystemLists.OpenRecordset("SELECT COUNT(*) AS [N] FROM [Lists] WHERE [FolderID] = -7").Fields("N").Value))
+    End Sub
+
 End Class
