@@ -76,8 +76,9 @@ Partial Public Class CNeuralNetwork
                                 ByVal nIndividual As Integer, _
                                 ByVal bUpdate As Boolean, _
                                 Optional ByVal nEpoch As Integer = 0)
-        ' Any error ends the save without notice. Rows already inserted stay in the tables,
-        ' because nothing here wraps them in a transaction.
+        ' Any error ends the save and is logged and passed on to SaveNetwork. Rows already
+        ' inserted stay in the tables, because nothing here wraps them in a transaction.
+        Dim sNativeInfo As String = ""
         Try
             Dim nLayerNeurons As Short
             Dim nNeuron As Integer, nInput As Integer
@@ -207,7 +208,9 @@ Partial Public Class CNeuralNetwork
                     Next
                 Next
             End If
-        Catch
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
+                          "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeInfo, False)
         End Try
     End Sub
     

@@ -91,6 +91,42 @@ Public Class NeuralNetworkTests
     End Sub
 
     ''' <summary>
+    ''' A network trained again on the same strategy with fewer hidden neurons: its stored layer
+    ''' has a weight column a neuron, so the new rows do not fit, and the training says so.
+    ''' </summary>
+    <Fact>
+    Public Sub RetrainingThatCannotBeSavedFails()
+        Dim sPath As String = NewStrategy()
+        Dim afInputs(1, 19) As Single
+        Dim afTarget(19) As Single
+        For nRec As Integer = 0 To 19
+            afInputs(0, nRec) = nRec Mod 2
+            afInputs(1, nRec) = (nRec \ 2) Mod 2
+            afTarget(nRec) = CInt(afInputs(0, nRec)) Xor CInt(afInputs(1, nRec))
+        Next
+        StoreSamples(sPath, afInputs, afTarget)
+        Dim anTypes() As Integer = {3, 3}
+        For Each nHidden As Integer In {6, 4}
+            Dim oLong As CNeuralNetwork = NewNetwork(sPath)
+            oLong.HiddenNeurons = nHidden
+            oLong.Epochs = 20
+            Dim oShort As CNeuralNetwork = NewNetwork(sPath)
+            oShort.Inputs = 0
+            Dim oRun As New frmNNRun
+            oRun.Show()
+            Try
+                If nHidden = 6 Then
+                    oRun.Run(ID, Nothing, Nothing, oLong, oShort, anTypes, anTypes, True)
+                Else
+                    Assert.ThrowsAny(Of Exception)(Sub() oRun.Run(ID, Nothing, Nothing, oLong, oShort, anTypes, anTypes, True))
+                End If
+            Finally
+                oRun.Dispose()
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>
     ''' A data-mining network of one input 1 to 20, whose target is 10 on odd inputs and 0 on even
     ''' ones: ten bins of two inputs each, so every bin holds one 10 and one 0 around its average 5.
     ''' The statistics the post-training analyzer reads back count both rows of each bin, the one at
