@@ -77,9 +77,10 @@ Public Function Initialize(ByVal nProfileMode As enuProfileMode) As Boolean
 
         Catch ex As Exception
 
-            ' Any failure here returns False without logging. The outer filter only sees
-            ' exceptions that escape the inner Try.
+            ' Any failure here is logged and passed on, as LoadData and SaveData do, so the caller
+            ' does not go on with a database that was never opened.
             Initialize = False
+            LogError(ex, Err.Number, ex.Message, False)
 
         End Try
 

@@ -96,4 +96,23 @@ Public Class NativeStoreTests
         oStore.Terminate()
     End Sub
 
+    ''' <summary>
+    ''' A profile whose database is not there yet, with the shipped empty one missing too: the
+    ''' store cannot be made, and the caller is told why, not handed a store that was never opened.
+    ''' </summary>
+    <Fact>
+    Public Sub AStoreThatCannotBeMadeSaysWhy()
+        ProgramFolder.Prepare()
+        Dim sInstall As String = IO.Path.Combine(ProgramFolder.msDir, "Database", "SymData_Install.mdb")
+        IO.File.Move(sInstall, sInstall & ".away")
+        Try
+            Dim oStore As INSLoadSave = New CLSDalriza
+            Dim adRead() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single
+            Assert.Throws(Of IO.FileNotFoundException)(Function() oStore.LoadData("IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuTest, 100, Now, enuPeriodicity.enuPeriodDaily, 1,
+                                                                                  adRead, afO, afH, afL, afC, afV, afOI, Nothing, Nothing))
+        Finally
+            IO.File.Move(sInstall & ".away", sInstall)
+        End Try
+    End Sub
+
 End Class
