@@ -101,6 +101,9 @@ Public Class CCompactDatabase
             ' This is thrown from a Catch clause, so it propagates to the thread's general handler
             ' and stops the remaining files.
             Throw New CNSException(enuNSError.enuUserAbort, String.Format("Compact Database {0} Aborted", sDBPath))
+        Catch oEx As CNSException When oEx.ErrorCode = enuNSError.enuUserAbort
+            ' The abort that CompactDatabase has reset goes on to the thread's handler as well.
+            Throw
         Catch oEx As Exception
             ZenveLor.modOTError.Log(String.Format("Compact database {0} failed.{1}{2}", sDBPath, vbCrLf, oEx.ToString))
         End Try
@@ -135,9 +138,9 @@ Public Class CCompactDatabase
 
                 End If
             Catch oEx As Threading.ThreadAbortException
-                ' Because the abort is reset, the CNSException thrown below reaches
-                ' CompactDatabaseInternal's general handler. It is logged there and the next file
-                ' is processed.
+                ' Because the abort is reset, the CNSException thrown below passes through
+                ' CompactDatabaseInternal to the thread's general handler, which stops the
+                ' remaining files.
                 Threading.Thread.ResetAbort()
                 Throw New CNSException(enuNSError.enuUserAbort, String.Format("Compact Database {0} Aborted", sDBPath))
             Finally
