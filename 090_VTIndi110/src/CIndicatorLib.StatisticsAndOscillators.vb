@@ -170,9 +170,9 @@ Partial Public Class CIndicatorLib
 
             For nRec = nStartRec To (nStartRec + nNumRec - 1)
                 ' CBool on a Single is True for any nonzero value, so a zero deviation gives 0
-                ' instead of a division by zero. Records with an index below nPeriods also get 0,
-                ' not the marker.
-                If (nRec >= nPeriods) AndAlso (CBool(afStdDev1(nRec))) AndAlso (CBool(afStdDev2(nRec))) Then
+                ' instead of a division by zero. Records before the first full window, below
+                ' nStartRec + nPeriods - 1, also get 0, not the marker.
+                If (nRec >= nStartRec + nPeriods - 1) AndAlso (CBool(afStdDev1(nRec))) AndAlso (CBool(afStdDev2(nRec))) Then
                     ' Covariance over the product of the two deviations. indCoVariance divides by
                     ' nPeriods, so the deviations need the same divisor for the ratio to stay
                     ' within -1 and 1.

@@ -144,6 +144,18 @@ Public Class IndicatorTests
     End Sub
 
     <Fact>
+    Public Sub CorrelationStartsAtTheFirstFullWindowOfTheStartRecord()
+        ' 1, 2, 3 against 2, 4, 6 correlate fully on record 2, the first with 3 records.
+        Dim afCorr() As Single = Nothing
+        Assert.True(Library().indCorrelation(0, 4, New Single() {1, 2, 3, 5}, New Single() {2, 4, 6, 10}, 3, afCorr))
+        Assert.Equal(1.0F, afCorr(2), 4)
+        ' From record 2 over 2 records: record 2 has no full window (0); 1, 2 against 3, 5 and 2, 4
+        ' against 5, 9 correlate fully.
+        Assert.True(Library().indCorrelation(2, 3, New Single() {9, 9, 1, 2, 4}, New Single() {9, 9, 3, 5, 9}, 2, afCorr))
+        Assert.Equal(New Single() {0, 1, 1}, afCorr.Skip(2).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub BollingerBandsLieTheDeviationsAroundTheAverage()
         ' 3 bars, 2 deviations: 10, 12, 14 average 12 with a deviation of sqrt(8 / 3); 12, 14, 13
         ' average 13 with sqrt(2 / 3). Longs get the upper band, shorts the lower.
