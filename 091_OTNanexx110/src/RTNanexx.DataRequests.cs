@@ -309,10 +309,11 @@ public partial class RTNanexx : ZenveLor.IOTRealTimeV2
                 }
 
                 // Descending weekly data is reversed to ascending order, but only within the
-                // filled range. arDates is not reversed, so arDates[0] still holds the first
-                // received date.
+                // filled range. arDates is reversed with the bars, so arDates[0] holds the oldest
+                // date, which the follow-up request below ends at.
                 if (nNumRecs > 0 && dataRequest.Periodicity == enuPeriodicity.enuPeriodWeekly && mHistorySettings.WeeklyDataDesc)
                 {
+                    Array.Reverse(arDates, 0, nNumRecs);
                     Array.Reverse(arDateTimes, 0, nNumRecs);
                     Array.Reverse(arOpens, 0, nNumRecs);
                     Array.Reverse(arHighs, 0, nNumRecs);
