@@ -265,8 +265,9 @@ Friend Class ctlCashTransactions
         cmdEditEntry.Enabled = tdbCashTrans.SelectedRows.Count <> 0 And Not mbVirtualBroker
         cmdDeleteEntry.Enabled = tdbCashTrans.SelectedRows.Count <> 0 And Not mbVirtualBroker
         cmdAddEntry.Visible = cmdAddEntry.Enabled
-        cmdEditEntry.Visible = cmdEditEntry.Enabled
-        cmdDeleteEntry.Visible = cmdDeleteEntry.Enabled
+        ' The broker alone decides whether Edit and Delete show; the selection only enables them.
+        cmdEditEntry.Visible = Not mbVirtualBroker
+        cmdDeleteEntry.Visible = Not mbVirtualBroker
     End Sub
 
     Private Sub InitializeDataTable()

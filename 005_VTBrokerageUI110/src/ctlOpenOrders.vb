@@ -494,9 +494,11 @@ Friend Class ctlOpenOrders
         InitializeGrid(oINI)
 
         ' With the Edit button hidden, Cancel moves into its slot so no gap is left at the top
-        ' right.
-        cmdEditOrder.Visible = (tdbOpenOrders.SelectedRows.Count <> 0) And Not mbLiveBroker
-        If Not cmdEditOrder.Visible Then
+        ' right. The broker alone decides whether Edit shows; the selection only enables it.
+        ' Visible reads False until the window is shown, so the broker is tested here.
+        cmdEditOrder.Enabled = (tdbOpenOrders.SelectedRows.Count <> 0) And Not mbLiveBroker
+        cmdEditOrder.Visible = Not mbLiveBroker
+        If mbLiveBroker Then
             cmdCancelOrder.Location = cmdEditOrder.Location
         End If
         cmdCancelOrder.Enabled = (tdbOpenOrders.SelectedRows.Count <> 0)

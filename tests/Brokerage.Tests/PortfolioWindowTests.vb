@@ -124,4 +124,30 @@ Public Class PortfolioWindowTests
         oForm.Shutdown()
     End Sub
 
+    ''' <summary>A broker that is not virtual (the paper broker out of virtual mode) shows Edit Order
+    ''' and the cash page's Edit and Delete Entry beside the grids; a virtual one hides Edit Order.</summary>
+    <Fact>
+    Public Sub TheEditButtonsShowForABrokerThatIsNotVirtual()
+        NewBrokerageDB()
+        For Each bVirtual As Boolean In {False, True}
+            Dim oForm As New frmBrokerManager
+            oForm.Initialize(bVirtual, False, False, False, MadeObject(Of IBrokerClient).Make("Broker", "Paper", "PaperBased", True), MadeObject(Of ITradePlanManager).Make(), MadeObject(Of IOTUtility).Make(), 0)
+            oForm.Show()
+            ' A virtual broker's window has no cash page.
+            For Each sButton As String In If(bVirtual, {"cmdEditOrder"}, {"cmdEditOrder", "cmdEditEntry", "cmdDeleteEntry"})
+                Dim oButton As Control = oForm.Controls.Find(sButton, True)(0), oPage As Control = oButton
+                Do Until TypeOf oPage Is TabPage
+                    oPage = oPage.Parent
+                Loop
+                CType(oPage.Parent, TabControl).SelectedTab = CType(oPage, TabPage)
+                Application.DoEvents()
+                Assert.True(oButton.Visible = Not bVirtual, sButton)
+            Next
+            ' Cancel Order moves up to Edit's row only where Edit is hidden.
+            Assert.True((oForm.Controls.Find("cmdCancelOrder", True)(0).Top = oForm.Controls.Find("cmdEditOrder", True)(0).Top) = bVirtual)
+            oForm.Shutdown()
+        Next
+        Assert.Equal("", ErrorLog())
+    End Sub
+
 End Class
