@@ -440,13 +440,13 @@ Partial Public Class CRTData
 
                 oDP.SetPrice(nLastIndex, fOpen, fHigh, fLow, fClose, fVolume, 0)
 
-                ' In detrend mode weight 2 is the last detrend ratio; otherwise it is the other
-                ' symbol's signed weight.
+                ' In detrend mode weight 2 is the negated last detrend ratio, as the full build
+                ' sets it; otherwise it is the other symbol's signed weight.
                 If bSym1 = True Then
                     oDP.RightEdgePairWeight1 = fOptionFactor1
                     If mtRatioSettings.UseDetrend OrElse _
                         mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
-                        oDP.RightEdgePairWeight2 = mnRatios(nDetrendIndex - 1)
+                        oDP.RightEdgePairWeight2 = -mnRatios(nDetrendIndex - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor2
                     End If
@@ -454,7 +454,7 @@ Partial Public Class CRTData
                     oDP.RightEdgePairWeight1 = fOptionFactor2
                     If mtRatioSettings.UseDetrend OrElse _
                         mtRatioSettings.RatioType = enuPairRatioDateType.Current Then
-                        oDP.RightEdgePairWeight2 = mnRatios(nDetrendIndex - 1)
+                        oDP.RightEdgePairWeight2 = -mnRatios(nDetrendIndex - 1)
                     Else
                         oDP.RightEdgePairWeight2 = fOptionFactor1
                     End If

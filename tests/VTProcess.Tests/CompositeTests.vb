@@ -75,4 +75,33 @@ Public Class CompositeTests
         Assert.False(oSpread.DataOutdated)
     End Sub
 
+    ''' <summary>
+    ''' A detrended spread: a trade of a leg refreshes the last bar with the same negated ratio as
+    ''' weight 2 that the full build set, so the right edge keeps its sign.
+    ''' </summary>
+    <Fact>
+    Public Sub ATradeKeepsTheDetrendedSpreadsRightEdgeWeight()
+        NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+        goGlobals.gdbProfile.Execute("CREATE TABLE Spreads (Symbol TEXT, CreatedBy INTEGER, Sym1 TEXT, Sym2 TEXT, Wt1 REAL, Wt2 REAL, " &
+                                     "Operator TEXT, Type1 INTEGER, Type2 INTEGER, UseDetrend INTEGER, DetrendPeriod INTEGER, RatioMethod INTEGER, " &
+                                     "RatioLookbackPeriod INTEGER, RefSymbol TEXT, RatioType INTEGER, RatioDate DATETIME)")
+        goGlobals.gdbProfile.Execute("INSERT INTO Spreads VALUES ('ACME-BOLT', 1, 'ACME', 'BOLT', 1, 1, '-', 1, 1, 1, 2, 0, 2, '$SPX', 3, NULL)")
+        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("ResolveSymbolEx", New Func(Of Object(), Object)(
+            Function(aoArgs)
+                aoArgs(5) = New tSymbol With {.sSymbol = CStr(aoArgs(0)), .sCountry = "US", .sExchange = "NASDAQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
+                Return True
+            End Function))
+        Dim oSpread As CRTData = modMain.goDataServer.GetReference("ACME-BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStockSpread, Nothing)
+        Dim oACME As CRTData = modMain.goDataServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
+        FeedDailyBars(oACME, {100, 102, 104})
+        FeedDailyBars(modMain.goDataServer.GetReference("BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing), {50, 51, 52})
+        oSpread.RecalculateGroupData()
+        Dim oDaily As VTVotingEngine110.CDP = CType(oSpread.DPObject(enuPeriodicity.enuPeriodDaily, 1), VTVotingEngine110.CDP)
+        Dim fBuilt As Single = oDaily.RightEdgePairWeight2
+        Assert.True(fBuilt < 0, ErrorLog())
+
+        CType(oSpread, IOTDataNotify).NotifyTick(oACME, True, True)
+        Assert.Equal(fBuilt, oDaily.RightEdgePairWeight2)
+    End Sub
+
 End Class
