@@ -893,19 +893,31 @@ Partial Public Class CPeriod
 
             ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodThreeLineBreak, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
                 nPeriodicity = enuPeriodicity.enuPeriodThreeLineBreak
-                ' The base part is parsed by a recursive call. Its own base and parameters go to
-                ' temporaries passed as Nothing and are dropped.
-                GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
+                ' Text without a dash has no base part (ParseTimeframe returns the whole text as
+                ' the base): the period is its own base, as GetDescription wrote it.
+                If sBaseDescription = sDescription Then
+                    nBasePeriodicity = nPeriodicity
+                    nBaseCompression = nCompression
+                Else
+                    ' The base part is parsed by a recursive call. Its own base and parameters go to
+                    ' temporaries passed as Nothing and are dropped.
+                    GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
-                ' The base is also packed into the compression, so a period that is its own base
-                ' can still be described with its base later through DecodeCompression.
-                nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
+                    ' The base is also packed into the compression, so a period that is its own base
+                    ' can still be described with its base later through DecodeCompression.
+                    nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
+                End If
 
             ElseIf bTmp = (StrComp(GetDescription(enuPeriodicity.enuPeriodHeikinAshi, nCompression, nFormat), sMainDescription, CompareMethod.Text) = 0) Then
                 nPeriodicity = enuPeriodicity.enuPeriodHeikinAshi
-                GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
+                If sBaseDescription = sDescription Then
+                    nBasePeriodicity = nPeriodicity
+                    nBaseCompression = nCompression
+                Else
+                    GetTimeframe(sBaseDescription, nFormat, nBasePeriodicity, nBaseCompression, Nothing, Nothing, Nothing)
 
-                nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
+                    nCompression = CodeCompression(nBasePeriodicity, nBaseCompression)
+                End If
 
             ElseIf bTmp = (StrComp( _
                         GetDescription(enuPeriodicity.enuPeriodVolume, nCompression, sParameters, nFormat), _

@@ -1148,7 +1148,7 @@ Public MustInherit Class CPrivoTraMethodBase
         Dim nCompression As Short
         Dim oDPBase As ZenveLor.CNSDPBase
         Dim bMeasurementFound As Boolean
-        Dim sUniqueKey As String = sVBAIndicator & ";" & tSymbol.sSymbol & ";" & tSymbol.sCountry & ";" & tSymbol.sExchange & ";" & tSymbol.nSymbolType & ";" & nPeriodicity.ToString & ";" & nCompression.ToString
+        Dim sUniqueKey As String
 
         fValue = 0
         sErrorMsg = ""
@@ -1159,6 +1159,8 @@ Public MustInherit Class CPrivoTraMethodBase
         End If
 
         moOTUtility.GetCurrentPC(nPeriodicity, nCompression)
+        ' The key names the chart's current timeframe, so each timeframe keeps its own series.
+        sUniqueKey = sVBAIndicator & ";" & tSymbol.sSymbol & ";" & tSymbol.sCountry & ";" & tSymbol.sExchange & ";" & tSymbol.nSymbolType & ";" & nPeriodicity.ToString & ";" & nCompression.ToString
 
         If goGlobals.Mode = enuMode.SIMULATION_MODE Then
             ' A cached result skips both data loading and calculation.

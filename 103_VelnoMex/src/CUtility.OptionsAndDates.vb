@@ -349,7 +349,7 @@ Partial Public Class CUtility
         Dim sNativeException As String = String.Empty
 
         Try
-            Return modOptionsUtils.BuildOptionSymbolDalriza(bCall, sUnderlyingSymbol, dExpirationDate, fStrikePrice)
+            Return modOptionsUtils.BuildOptionSymbolOSI(bCall, sUnderlyingSymbol, dExpirationDate, fStrikePrice)
 
         Catch ex As Exception When FilterNativeException(GetExceptionPointers, sNativeException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeException, False)

@@ -28,6 +28,22 @@ Public Class PeriodTests
         Assert.Equal(nPeriodicity, oPeriod.Periodicity)
         Assert.Equal(nCompression, oPeriod.Compression)
     End Sub
+
+    ''' <summary>
+    ''' A chart type that is its own base, as the fuzzy setter makes it ("HA", "3L"), reads back
+    ''' from its own description ("HEIKINASHI", "3LINE BREAK") as that type on itself.
+    ''' </summary>
+    <Theory>
+    <InlineData("HA", enuPeriodicity.enuPeriodHeikinAshi)>
+    <InlineData("3L", enuPeriodicity.enuPeriodThreeLineBreak)>
+    Public Sub OwnBaseChartTypesReadTheirDescriptionBack(ByVal sText As String, ByVal nPeriodicity As enuPeriodicity)
+        Dim oPeriod As New CPeriod()
+        oPeriod.SetPCFromFuzzyDescription(sText)
+        Dim oRead As New CPeriod()
+        oRead.Description = oPeriod.Description
+        Assert.Equal(nPeriodicity, oRead.Periodicity)
+        Assert.Equal(nPeriodicity, oRead.BasePeriodicity)
+    End Sub
 End Class
 
 Public Class IniTests
@@ -79,6 +95,13 @@ Public Class OrderUtilsTests
     Public Sub OrderTypesAreNamedForTheUser()
         Assert.Equal("Limit on Close", COrderUtils.OrderTypeToString(IOrder.enuOrderType.enuLimitClose))
         Assert.Equal("Market", COrderUtils.OrderTypeToString(IOrder.enuOrderType.enuMarket))
+    End Sub
+
+    ''' <summary>The utility's OSI builder writes the 21-character OSI symbol.</summary>
+    <Fact>
+    Public Sub OptionSymbolsAreBuiltInOSIFormat()
+        NewProgramFolder()
+        Assert.Equal("XYZ   230317C00047500", New CUtility().BuildOptionSymbolOSI(True, "XYZ", #3/17/2023#, 47.5F))
     End Sub
 
     <Fact>
