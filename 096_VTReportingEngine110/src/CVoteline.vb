@@ -52,6 +52,7 @@ Public Class CVoteline
 
         ShowReport(oRpt, ZenveLor.enuReportTypes.enuVoteLineReport, TITLE_VOTELINE_REPORT, _
                    Nothing, bPrint, True)
+        Return True
     End Function
 
     Private Function GenerateVotelineSummary(ByVal bPrint As Boolean) As Boolean
@@ -63,6 +64,7 @@ Public Class CVoteline
 
         ShowReport(oRpt, ZenveLor.enuReportTypes.enuVoteLineSummary, TITLE_VOTELINE_SUMMARY, _
                    Nothing, bPrint, True)
+        Return True
     End Function
 
 #End Region

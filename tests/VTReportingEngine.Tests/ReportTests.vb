@@ -188,6 +188,25 @@ Public Class ReportTests
         Assert.Equal({"Made", "0", "0", "0"}, colShown("Perf_Summ_Shorts").Single(Function(r) r(0) = "Made").Take(4).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' The voteline reports (the report setup's Voteline and Voteline Summary) open in the report
+    ''' window and answer that they were shown.
+    ''' </summary>
+    <Theory>
+    <InlineData(enuReportTypes.enuVoteLineReport, "Voteline Report")>
+    <InlineData(enuReportTypes.enuVoteLineSummary, "Voteline Summary Report")>
+    Public Sub VotelineReportsAnswerThatTheyWereShown(ByVal nReportType As enuReportTypes, ByVal sTitle As String)
+        ProgramFolder.NewFolder()
+        Dim bShown As Boolean
+        Dim sShownTitle As String = Nothing
+        ProgramFolder.ShowAndRead(Sub() bShown = New CVoteline().GenerateReport(nReportType, False),
+                                  Sub(f) sShownTitle = f.Text)
+
+        Assert.Equal("", ProgramFolder.ErrorLog())
+        Assert.Contains(sTitle, sShownTitle)
+        Assert.True(bShown)
+    End Sub
+
     Private Shared msColumns() As String = {"TradeID", "SymbolID", "Symbol", "Country", "Exchange", "SymbolType", "Quantity", "Long", "EntryDate", "EntryPrice", "ExitDate", "ExitPrice", "GainLoss", "GainLossPercent", "CurrentEquity"}
 
     Private Shared Function Cells(ByVal asRow() As String, ByVal ParamArray asColumns() As String) As String()
