@@ -371,7 +371,7 @@ Friend Class CIBUtils
             Case FIELD_EQUITY
                 oAccount.CurrentEquity = Double.Parse(sValue, goUSCulture)
             Case FIELD_INITIAL_MARGIN        'IB passes in %ages!!!
-                oAccount.Margin = Double.Parse(sValue, goUSCulture) / 10
+                oAccount.Margin = Double.Parse(sValue, goUSCulture) / 100
             Case Else
                 Return False
         End Select

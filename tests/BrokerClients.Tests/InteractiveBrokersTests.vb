@@ -69,6 +69,19 @@ Public Class InteractiveBrokersTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    ''' <summary>
+    ''' TWS reports the account's initial margin requirement in percent: the account keeps it as
+    ''' the fraction its other margins are (50 percent is 0.5, as the new account's 0.25).
+    ''' </summary>
+    <Fact>
+    Public Sub TheInitialMarginTWSReportsInPercentIsKeptAsAFraction()
+        Dim oClient As IBrokerClient = ConnectedClient(New List(Of String))
+        CType(oClient, com.ib.client.EWrapper).updateAccountValue("FullInitMarginReq", "50.00", "USD", "DU100001")
+        Assert.True(PumpUntil(Function() oClient.DefaultAccount.Margin <> 0.25))
+        Assert.Equal(0.5, oClient.DefaultAccount.Margin)
+        oClient.Disconnect()
+    End Sub
+
     <Fact>
     Public Sub AnOrderTWSRejectsLeavesTheOpenOrdersAsRejected()
         Dim colEvents As New List(Of String)
