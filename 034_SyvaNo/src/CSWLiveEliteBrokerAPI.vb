@@ -230,6 +230,9 @@ Public Class CSWLiveEliteBrokerAPI
 
         'Lets go baby!
         Dim oContext As New InstanceContext(Me)
+        ' A proxy that a failed attempt left open (its login failed while the reconnect thread
+        ' runs) is aborted before the new one takes its place.
+        If moProxy IsNot Nothing Then moProxy.Abort()
         moProxy = New CSWLiveEliteBrokerChannel(oContext, "SWLiveEliteBrokerTcp", msAddress)
 
         'Set custom timeout
