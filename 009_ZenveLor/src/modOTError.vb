@@ -799,9 +799,10 @@ HandleGenericSystemError:
         Dim stack As StackTrace = New StackTrace(True)
         ' Frame 0 is this method and frame 2 the caller of the public wrapper. If both are in the
         ' same source file, the wrapper was called from inside this module, where
-        ' GetCallingAssembly would name this assembly instead of the client.
+        ' GetCallingAssembly would name this assembly instead of the client. Without debug
+        ' symbols no frame has a file name, and nothing is compared.
         If stack.FrameCount > 2 Then
-            If stack.GetFrame(0).GetFileName = stack.GetFrame(2).GetFileName Then
+            If stack.GetFrame(0).GetFileName IsNot Nothing AndAlso stack.GetFrame(0).GetFileName = stack.GetFrame(2).GetFileName Then
                 Throw New System.ApplicationException("This method should not be called from within this module.")
             End If
         End If
