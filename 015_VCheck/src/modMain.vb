@@ -349,7 +349,7 @@ Public Module modMain
                     vReqFileVer = Split(sReqVers, ".")
                     sResult = "current:"
 
-                    For iArray = 0 To UBound(vFileVer) - 1
+                    For iArray = 0 To UBound(vFileVer)
                         If IsNumeric(vFileVer(iArray)) Then
                             ' Each compared part must fit Int16 (at most 32767). The required
                             ' version needs at least as many parts as are compared here.

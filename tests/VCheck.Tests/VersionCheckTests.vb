@@ -25,10 +25,11 @@ Public Class VersionCheckTests
         File.Copy(GetType(VCheck.frmMain).Assembly.Location, Path.Combine(msDir, msProduct))
         File.Copy(GetType(Uri).Assembly.Location, Path.Combine(msDir, "Dlls", "System.dll"))
         File.Copy(GetType(System.Xml.XmlDocument).Assembly.Location, Path.Combine(msDir, "Dlls", "System.Xml.dll"))
+        File.Copy(GetType(System.Linq.Enumerable).Assembly.Location, Path.Combine(msDir, "Dlls", "System.Core.dll"))
         File.WriteAllText(Path.Combine(msDir, "Database", "vtcln.ini"), String.Join(vbCrLf, New String() {
             "[GENERAL]", "PRODUCT=" & msProduct, "ProductName=VelmeVik", "ProjectINI=Database\VTWeb.INI",
             "[VTDIR]", msProduct & "=99.9.9.9", "Missing.exe=1.0.0.0",
-            "[VTDIRDlls]", "System.dll=2.0.0.0", "System.Xml.dll=9.0.0.0"}))
+            "[VTDIRDlls]", "System.dll=2.0.0.0", "System.Xml.dll=9.0.0.0", "System.Core.dll=4.0.0.1"}))
         Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\" & msProduct)
             oKey.SetValue("Path", msDir)
         End Using
@@ -66,6 +67,8 @@ Public Class VersionCheckTests
             Assert.Matches("\*error\*\s+Missing\.exe\s+N/A", sLog)
             Assert.Matches("newer:\s+System\.dll\s+4\.", sLog)
             Assert.Matches("\*error\*\s+System\.Xml\.dll\s+4\.", sLog)
+            ' Older only in the last part of the version.
+            Assert.Matches("\*error\*\s+System\.Core\.dll\s+4\.0\.0\.0\s", sLog)
             Assert.Contains("Currently running processes", sLog)
             Assert.Contains("mono", sLog)
             Assert.True(oForm.cmdSend.Enabled AndAlso oForm.cmdView.Enabled AndAlso oForm.cmdDupes.Enabled)
