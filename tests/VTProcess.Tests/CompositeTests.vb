@@ -19,6 +19,23 @@ Public Class CompositeTests
     End Sub
 
     ''' <summary>
+    ''' The spread ACME-BOLT (1 ACME - 1 BOLT) as the profile's Spreads table defines it, sRatio
+    ''' giving its UseDetrend to RatioType columns; its legs resolve to the stocks of the list.
+    ''' </summary>
+    Private Shared Function NewSpread(ByVal sRatio As String) As CRTData
+        goGlobals.gdbProfile.Execute("CREATE TABLE Spreads (Symbol TEXT, CreatedBy INTEGER, Sym1 TEXT, Sym2 TEXT, Wt1 REAL, Wt2 REAL, " &
+                                     "Operator TEXT, Type1 INTEGER, Type2 INTEGER, UseDetrend INTEGER, DetrendPeriod INTEGER, RatioMethod INTEGER, " &
+                                     "RatioLookbackPeriod INTEGER, RefSymbol TEXT, RatioType INTEGER, RatioDate DATETIME)")
+        goGlobals.gdbProfile.Execute("INSERT INTO Spreads VALUES ('ACME-BOLT', 1, 'ACME', 'BOLT', 1, 1, '-', 1, 1, " & sRatio & ", NULL)")
+        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("ResolveSymbolEx", New Func(Of Object(), Object)(
+            Function(aoArgs)
+                aoArgs(5) = New tSymbol With {.sSymbol = CStr(aoArgs(0)), .sCountry = "US", .sExchange = "NASDAQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
+                Return True
+            End Function))
+        Return modMain.goDataServer.GetReference("ACME-BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStockSpread, Nothing)
+    End Function
+
+    ''' <summary>
     ''' A sector of a stock and a yield-curve spot: the spot is left out of the average, so the
     ''' sector's closes are the stock's.
     ''' </summary>
@@ -54,17 +71,7 @@ Public Class CompositeTests
         NewFolder(New CPeriod(enuPeriodicity.enuPeriodHeikinAshi, 1, enuPeriodicity.enuPeriodDaily, 1, String.Empty))
         ' As the start sets it for a profile that is not real-time (CVTLaunch).
         modMain.goDataServer.EOD = True
-        goGlobals.gdbProfile.Execute("CREATE TABLE Spreads (Symbol TEXT, CreatedBy INTEGER, Sym1 TEXT, Sym2 TEXT, Wt1 REAL, Wt2 REAL, " &
-                                     "Operator TEXT, Type1 INTEGER, Type2 INTEGER, UseDetrend INTEGER, DetrendPeriod INTEGER, RatioMethod INTEGER, " &
-                                     "RatioLookbackPeriod INTEGER, RefSymbol TEXT, RatioType INTEGER, RatioDate DATETIME)")
-        goGlobals.gdbProfile.Execute("INSERT INTO Spreads VALUES ('ACME-BOLT', 1, 'ACME', 'BOLT', 1, 1, '-', 1, 1, 0, 10, 0, 90, '$SPX', 0, NULL)")
-        ' The legs resolve to the stocks of the symbol list.
-        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("ResolveSymbolEx", New Func(Of Object(), Object)(
-            Function(aoArgs)
-                aoArgs(5) = New tSymbol With {.sSymbol = CStr(aoArgs(0)), .sCountry = "US", .sExchange = "NASDAQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
-                Return True
-            End Function))
-        Dim oSpread As CRTData = modMain.goDataServer.GetReference("ACME-BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStockSpread, Nothing)
+        Dim oSpread As CRTData = NewSpread("0, 10, 0, 90, '$SPX', 0")
         Assert.True(oSpread.PairTrader, ErrorLog())
         modMain.goDataServer.AddPCToLoad(New CPeriod(enuPeriodicity.enuPeriodDaily, 1), False)
 
@@ -82,16 +89,8 @@ Public Class CompositeTests
     <Fact>
     Public Sub ATradeKeepsTheDetrendedSpreadsRightEdgeWeight()
         NewFolder(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
-        goGlobals.gdbProfile.Execute("CREATE TABLE Spreads (Symbol TEXT, CreatedBy INTEGER, Sym1 TEXT, Sym2 TEXT, Wt1 REAL, Wt2 REAL, " &
-                                     "Operator TEXT, Type1 INTEGER, Type2 INTEGER, UseDetrend INTEGER, DetrendPeriod INTEGER, RatioMethod INTEGER, " &
-                                     "RatioLookbackPeriod INTEGER, RefSymbol TEXT, RatioType INTEGER, RatioDate DATETIME)")
-        goGlobals.gdbProfile.Execute("INSERT INTO Spreads VALUES ('ACME-BOLT', 1, 'ACME', 'BOLT', 1, 1, '-', 1, 1, 1, 2, 0, 2, '$SPX', 3, NULL)")
-        goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("ResolveSymbolEx", New Func(Of Object(), Object)(
-            Function(aoArgs)
-                aoArgs(5) = New tSymbol With {.sSymbol = CStr(aoArgs(0)), .sCountry = "US", .sExchange = "NASDAQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock}
-                Return True
-            End Function))
-        Dim oSpread As CRTData = modMain.goDataServer.GetReference("ACME-BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStockSpread, Nothing)
+        ' Detrended (UseDetrend 1, period 2) with a dynamic ratio (RatioType 3) over 2 bars.
+        Dim oSpread As CRTData = NewSpread("1, 2, 0, 2, '$SPX', 3")
         Dim oACME As CRTData = modMain.goDataServer.GetReference("ACME", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing)
         FeedDailyBars(oACME, {100, 102, 104})
         FeedDailyBars(modMain.goDataServer.GetReference("BOLT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock, Nothing), {50, 51, 52})
