@@ -372,7 +372,7 @@ Friend Class CMBUtils
             Case VALUE_MARKET_TRAIL
                 Return ZenveLor.IOrder.enuOrderType.enuMarketTrail
             Case VALUE_MARKET_TTO
-                Return ZenveLor.IOrder.enuOrderType.enuLimitTTO
+                Return ZenveLor.IOrder.enuOrderType.enuMarketTTO
             Case VALUE_NORMAL
                 Return ZenveLor.IOrder.enuOrderType.enuNormal
             Case VALUE_NOW

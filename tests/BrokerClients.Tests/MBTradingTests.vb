@@ -59,6 +59,19 @@ Public Class MBTradingTests
         oClient.Disconnect()
     End Sub
 
+    ''' <summary>The broker's code for a market time-triggered order reads back as that type, not as a limit one.</summary>
+    <Fact>
+    Public Sub AMarketTimeTriggeredOrderReadsBackAsMarketTTO()
+        Dim oClient As IBrokerClient = NewClient()
+        Dim sError As String = "", bUnrecoverable As Boolean
+        Assert.True(oClient.Connect("trader1", "secret", "", "", 0, 0, "", "", 10, 0, "", "", "", "", bUnrecoverable, sError), sError)
+        Dim sToken As String = ""
+        Assert.True(oClient.PlaceOrder(StockOrder("IBM", "trader1", IOrder.enuOrderType.enuMarketTTO, 0), sToken, Nothing), sToken)
+        Assert.True(PumpUntil(Function() oClient.OpenOrderCollection.ContainsOrder(sToken)))
+        Assert.Equal(IOrder.enuOrderType.enuMarketTTO, oClient.OpenOrderCollection.Order(sToken).OrderType)
+        oClient.Disconnect()
+    End Sub
+
     <Fact>
     Public Sub WithoutAPasswordTheLoginFails()
         Dim oClient As IBrokerClient = NewClient()
