@@ -162,7 +162,7 @@ Public Class CIntrinsicTrendIndLine
             '-------------------------------------------------------------------------------------------------
             afLongIndicator = afUp.Clone()
             afShortIndicator = afLow.Clone()
-            bSeperateArrays = False
+            bSeperateArrays = True
             '-------------------------------------------------------------------------------------------------
             Return True
         Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCaller)

@@ -466,6 +466,29 @@ Public Class PluginLoaderTests
 
 #End Region
 
+#Region "Intrinsic Trend"
+
+    ''' <summary>
+    ''' 080's Intrinsic Trend Line at its defaults on 30 bars that zigzag upward: its upper band is
+    ''' the long series and its lower band the short series, two arrays that the caller is told
+    ''' apart, so the upper band is not dropped for the lower one.
+    ''' </summary>
+    <Fact>
+    Public Sub TheIntrinsicTrendLineGivesItsUpperAndLowerBandsApart()
+        Dim oIndicator As CIndicatorBase = moLib.CreateIndicatorObjectByName("Intrinsic Trend Line")
+        Dim aafBars(29)() As Single
+        For i As Integer = 0 To 29
+            Dim fClose As Single = 100 + i + CSng(If(i Mod 4 < 2, 1.5, -1.5))
+            aafBars(i) = Bar(fClose, fClose + 1, fClose - 1, fClose)
+        Next
+        Dim afLong() As Single = Nothing, afShort() As Single = Nothing, bSeparate As Boolean
+        Assert.True(oIndicator.GetEntryFilterData(Series(aafBars), New VTIndi110.CIndicatorLib, afLong, afShort, bSeparate))
+        Assert.True(bSeparate)
+        Assert.True(afLong(29) > afShort(29), afLong(29) & " over " & afShort(29))
+    End Sub
+
+#End Region
+
     ''' <summary>Daily bars from 1 July 2024.</summary>
     Private Shared Function Series(ByVal ParamArray aafBars()() As Single) As CMadeSeries
         Return New CMadeSeries(#7/1/2024#, 1440, aafBars)
