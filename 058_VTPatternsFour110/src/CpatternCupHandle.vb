@@ -336,7 +336,7 @@ NextFormBar:
     Public Overrides Sub PlotAllPatterns(oDP As CNSDPBase, oIndicatorLib As CIndicatorLibBase, oPlot As CSystemPlotBase)
         Dim sProcName As String = "PlotAllPatterns"
         Dim sStack As String = String.Empty
-        Dim atAllPatterns() As TypePatternData
+        Dim atAllPatterns() As TypePatternResult
         Dim nPatternCounter As Integer
         Dim tResult As TypePatternResult
 
@@ -349,8 +349,9 @@ NextFormBar:
                 Exit Sub
             End If
 
-            'get a list of all the patterns (this just gives dates and stuff....not actually values)
-            atAllPatterns = FindAllPatterns(oDP, oIndicatorLib)
+            'get a list of all the patterns (this just gives dates and stuff....not actually values); the
+            'results, unlike FindAllPatterns' list, keep the form date that the plot starts from
+            atAllPatterns = FindPatterns(oDP:=oDP, oIndicatorLib:=oIndicatorLib, atResults:=Nothing, nStartRec:=0, nEndRec:=oDP.NumRec - 1)
 
             If atAllPatterns Is Nothing OrElse atAllPatterns.Length = 0 Then
                 Exit Sub
@@ -359,10 +360,10 @@ NextFormBar:
             'step through the CPRM3 patterns and plot them
             For nPatternCounter = 0 To atAllPatterns.Length - 1
 
-                tResult.nDirection = atAllPatterns(nPatternCounter).nDirection
+                tResult = atAllPatterns(nPatternCounter)
 
                 'values need to be retrieved on the fly here...they are not actually available through the list of all patterns
-                Call Me.PlotSpecificPattern(oDP, oIndicatorLib, oPlot, tResult, atAllPatterns(nPatternCounter).nStartRec, atAllPatterns(nPatternCounter).nEndRec)
+                Call Me.PlotSpecificPattern(oDP, oIndicatorLib, oPlot, tResult, oDP.FindRecordByDate(tResult.dStartDate), oDP.FindRecordByDate(tResult.dEndDate))
 
                 ' Reset so no field from one pattern carries into the next call.
                 tResult = New TypePatternResult()

@@ -194,8 +194,7 @@ Public Class PatternTests
     ''' and 30 dip again before bar 31 rises: one cup of 18 bars, formed at bar 25 and ended at bar
     ''' 28, and no second pattern formed at the breakout bar.
     ''' </summary>
-    <Fact>
-    Public Sub CupAndHandleIsFoundOnceUpToItsBreakout()
+    Private Shared Function CupSeries() As CMadeDP
         Dim afOHLC As New List(Of Single)
         For k As Integer = 0 To 24
             Dim fMid As Single = CSng(If(k < 5, 12.5, 10 + 2.5 * ((k - 15) / 10) ^ 2))
@@ -208,7 +207,12 @@ Public Class PatternTests
         Next
         Dim oDP As New CMadeDP(Bars(afOHLC.ToArray()))
         oDP.AverageTrueRange = 1
+        Return oDP
+    End Function
 
+    <Fact>
+    Public Sub CupAndHandleIsFoundOnceUpToItsBreakout()
+        Dim oDP As CMadeDP = CupSeries()
         Dim oPattern As CPatternBase = CreateObject("VTPatternsFour110.CPatternCupHandle")
         Dim atResults() As CPatternBase.TypePatternResult = oPattern.FindPatterns(oDP, Nothing, Nothing, 0, oDP.NumRec - 1)
 
@@ -217,6 +221,18 @@ Public Class PatternTests
         Assert.Equal(New Date(2020, 1, 26), atResults(0).dFormDate)
         Assert.Equal(New Date(2020, 1, 29), atResults(0).dEndDate)
         Assert.Equal(18, atResults(0).afMeasurements(0))
+    End Sub
+
+    ''' <summary>
+    ''' Plotting every cup on the same bars draws the one found: its curve runs from the left lip
+    ''' (bar 7) to the form bar (bar 25).
+    ''' </summary>
+    <Fact>
+    Public Sub CupAndHandleIsPlottedFromItsLipToItsFormBar()
+        Dim oPlot As New CRecordingPlot
+        CType(CreateObject("VTPatternsFour110.CPatternCupHandle"), CPatternBase).PlotAllPatterns(CupSeries(), Nothing, oPlot)
+
+        Assert.Equal(New Object() {"PriceIndicator", 7, 25}, Assert.Single(oPlot.Calls).Take(3).ToArray())
     End Sub
 
     ''' <summary>
