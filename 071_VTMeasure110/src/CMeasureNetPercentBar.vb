@@ -163,15 +163,15 @@ Inherits ZenveLor.CMeasurementBase
 		Dim lCount As Integer
 
 		Try
-			' Unlike Transform, this always compares each close with the one directly before it,
-			' and mnNumBars is not used. Index 0 and any bar after a zero close stay 0.
+			' Like Transform, this compares each close with the one mnNumBars bars before it. Bars
+			' before mnNumBars and any bar whose earlier close is zero stay 0.
 			ReDim afValues(oDP.NumRec - 1)
 			afClose = oDP.ArrClose
 			fFullScale = GetFullScale(oDP.Period)
 
-			For lCount = 1 To oDP.NumRec - 1
-				If afClose(lCount - 1) <> 0 Then
-					afValues(lCount) = 100 * (afClose(lCount) - afClose(lCount - 1)) / afClose(lCount - 1) / fFullScale
+			For lCount = mnNumBars To oDP.NumRec - 1
+				If afClose(lCount - mnNumBars) <> 0 Then
+					afValues(lCount) = 100 * (afClose(lCount) - afClose(lCount - mnNumBars)) / afClose(lCount - mnNumBars) / fFullScale
 				End If
 			Next lCount
 

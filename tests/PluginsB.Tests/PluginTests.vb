@@ -196,4 +196,21 @@ Public Class PluginTests
         Assert.Equal(2200.0F, fValue, 2)
         Assert.Equal(2100.0F, fGhost, 2)
     End Sub
+
+    ''' <summary>
+    ''' Net percent (bar) over 2 periods, as the chart plots it: bar 10's close of 20 against bar
+    ''' 8's 18 on a daily full scale of 10 is 100 * 2 / 18 / 10 = 1.11, the bar's own value.
+    ''' </summary>
+    <Fact>
+    Public Sub NetPercentBarPlotsTheChangeOverItsPeriods()
+        Dim oMeasure As CMeasurementBase = Create(Of CMeasurementBase)(msMeasure, "VTMeasure110.CMeasureNetPercentBar")
+        Dim afValues() As Single = Nothing
+        Dim fValue, fGhost As Single
+        oMeasure.Parameter(0) = 2
+
+        Assert.True(oMeasure.TransformAll(RisingBars(), Nothing, afValues))
+        Assert.True(oMeasure.Transform(RisingBars(), Nothing, 10, False, Now, fValue, fGhost))
+        Assert.Equal(100 * 2 / 18.0F / 10, afValues(10), 4)
+        Assert.Equal(fValue, afValues(10), 4)
+    End Sub
 End Class
