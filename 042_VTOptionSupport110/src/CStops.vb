@@ -252,8 +252,8 @@ Public Class CStops_SimplePositionTrailingProfit
             afExitLow = oDP.ArrLow
         End If
 
-        ' The exit test below uses these arrays, so with mbUseClosePrice only closes can touch
-        ' the stop.
+        ' The exit test below uses the exit arrays above, so with bCloseThruStop only closes can
+        ' touch the stop.
         If mbUseClosePrice Then
             afHigh = oDP.ArrClose
             afLow = oDP.ArrClose
@@ -316,14 +316,14 @@ Public Class CStops_SimplePositionTrailingProfit
             If bLong Then
                 ' Long exits when the low reaches the level, short when the high does. The
                 ' touch bar becomes the exit bar.
-                If afLow(nBar) <= tExitInfo.fCurrentLossLevel Then
+                If afExitLow(nBar) <= tExitInfo.fCurrentLossLevel Then
                     tExitInfo.nExitBar = nBar
                     tExitInfo.nSigExit = enuStops.enuStopPositionTrailing
                     tExitInfo.bDirection = bLong
                     Exit Sub
                 End If
             Else
-                If afHigh(nBar) >= tExitInfo.fCurrentLossLevel Then
+                If afExitHigh(nBar) >= tExitInfo.fCurrentLossLevel Then
                     tExitInfo.nExitBar = nBar
                     tExitInfo.nSigExit = enuStops.enuStopPositionTrailing
                     tExitInfo.bDirection = bLong

@@ -71,6 +71,32 @@ Public Class PluginTests
     End Sub
 
     ''' <summary>
+    ''' Long 100 shares at 50 on bar 2, trailing 200 (points of position value) under it: 48 while
+    ''' the closes stay at or under 50. Bar 3's low 47.5 reaches it but its close 49 does not; bar 4
+    ''' closes at 47.8.
+    ''' </summary>
+    <Fact>
+    Public Sub ASimplePositionTrailingStopClosedThroughIgnoresALowThatOnlyTouchesIt()
+        Dim oDP As New CMadeSeries(#7/1/2024#, 1440, Bar(50, 51, 49, 50), Bar(50, 51, 49.5, 50), Bar(50, 51, 49.5, 50),
+                                   Bar(50, 50.5, 47.5, 49), Bar(49, 49.5, 47.5, 47.8), Bar(48, 49, 47, 48.5))
+        Dim oStop As CStopBase = Create(Of CStopBase)(msOption, "VTOptionSupport110.CStops_SimplePositionTrailingProfit")
+        oStop.Unit = enuPriceUnit.enuPriceUnitPoints
+        oStop.ParameterValue(0) = 200
+        Dim oPosition As New CPositionInfo(Nothing, True)
+        oPosition.Symbol = "MADE"
+        oPosition.SymbolType = enuSymbolType.enuSymbolTypeStock
+        oPosition.Quantity = 100
+        oPosition.EntryPrice = 50
+
+        For Each bCloseThruStop As Boolean In {False, True}
+            Dim tExit As New INSStops.TypeExitInfo()
+            tExit.nExitBar = 5
+            oStop.CalculateExit(True, oDP, Nothing, 2, 50, bCloseThruStop, Nothing, Nothing, New CPositionInfo() {oPosition}, tExit)
+            Assert.Equal(If(bCloseThruStop, 4, 3), tExit.nExitBar)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The up trailing stop trails as for a long whatever side it is asked for: 2 points under the
     ''' lows from bar 1 on, 98, 99, 101, then bar 5's low 100.8 reaches 101.
     ''' </summary>
