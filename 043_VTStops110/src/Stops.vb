@@ -600,8 +600,8 @@ Public Class CStops_ProfitPivotPoint
 
         Select Case PARAM_ADJ_CONST
           Case Else
-            ' Only parameter 1, the ATR period, is reported as adjustable.
-            Return nParamIndex = 1
+            ' Only parameter 0, the cushion that CalculateParam works out, is reported as adjustable.
+            Return nParamIndex = 0
         End Select
 
       Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, PARAM_ADJ_CONST)

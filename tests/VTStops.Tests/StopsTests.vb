@@ -152,6 +152,29 @@ Public Class StopsTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' The optimizer lets CalculateParam work out the parameters ParamAdjustable names: for the profit
+    ''' pivot stop (short at 97 on bar 16, the low pivot of 90 on bar 7) the one it changes is the
+    ''' cushion, not the ATR period or the bar limit.
+    ''' </summary>
+    <Fact>
+    Public Sub TheProfitPivotStopReportsAdjustableTheParameterCalculateParamWorksOut()
+        Dim afLow() As Single = {100, 99, 98, 97, 96, 95, 94, 90, 95, 95.5, 96, 96.5, 97, 97.5, 98, 98, 96, 95, 92, 88.5, 91}
+        Dim aafBars(afLow.Length - 1)() As Single
+        For i As Integer = 0 To afLow.Length - 1
+            aafBars(i) = Bar(afLow(i) + 1, afLow(i) + 2, afLow(i), afLow(i) + 1)
+        Next
+        Dim afBefore() As Single = {0, 14, 0}
+        Dim oStop As CStopBase = CreateStop("CStops_ProfitPivotPoint", enuPriceUnit.enuPriceUnitPoints, afBefore)
+        Dim fLevel As Single = 50
+
+        oStop.CalculateParam(97, fLevel, New CMadeDP(aafBars), Nothing, 16, 20, False)
+
+        For n As Integer = 0 To 2
+            Assert.Equal(oStop.ParameterValue(n) <> afBefore(n), oStop.ParamAdjustable(n))
+        Next
+    End Sub
+
     <Fact>
     Public Sub AnNBarStopExitsNBarsAfterEntry()
         Dim oDP As New CMadeSeries(Bar(100, 101, 99, 100), Bar(100, 101, 99, 100), Bar(100, 101, 99, 100), Bar(100, 101, 99, 100),
