@@ -636,7 +636,7 @@ Public Class CLSCSI
         If (nTotalRecords = 0) Then Return 0
 
         ' variable to decide on whether we need pick up the stuff from the extended bits
-        Dim nUseExtendedData As Boolean = If(tHeader.nExtendedFlag = "0"c, True, False)
+        Dim nUseExtendedData As Boolean = If(tHeader.nExtendedFlag = "0"c, False, True)
 
         ' If we have a record Load It.
         Dim tDataRec As CSIDataRec

@@ -107,6 +107,36 @@ Public Class VendorFileTests
     End Sub
 
     ''' <summary>
+    ''' A CSI file whose header's extended flag is "0" has its records' extended bits ignored: the
+    ''' close stays the stored 1075 (10.75), however its bits are set.
+    ''' </summary>
+    <Fact>
+    Public Sub ACsiFileFlaggedZeroIgnoresTheExtendedBits()
+        Dim sDir As String = ProgramFolder.NewDataFolder()
+        Using oMaster As New BinaryWriter(File.Create(Path.Combine(sDir, "QMASTER")))
+            oMaster.Write(New Byte(3) {}) : oMaster.Write(Text("TEST CORP", 20)) : oMaster.Write(Text("D", 1))
+            oMaster.Write(Text("", 4)) : oMaster.Write(Text("2", 2)) : oMaster.Write(New Byte(4) {})
+            oMaster.Write(Text("", 2)) : oMaster.Write(Text("S", 1)) : oMaster.Write(Text("", 1)) : oMaster.Write(New Byte(4) {})
+            oMaster.Write(Text("TEST", 6)) : oMaster.Write(Text("0", 1)) : oMaster.Write(0S) : oMaster.Write(New Byte(9) {})
+        End Using
+        Using oData As New BinaryWriter(File.Create(Path.Combine(sDir, "F001.dta")))
+            oData.Write(Mbf(1)) : oData.Write(New Byte(19) {}) : oData.Write(Text("0", 1)) : oData.Write(New Byte(6) {})
+            oData.Write(MsDate(#3/1/2024#)) : oData.Write(CByte(5))
+            For Each nPrice As Integer In {1050, 1100, 1000, 1075}
+                oData.Write(CUShort(nPrice))
+            Next
+            oData.Write(New Byte(15) {}) : oData.Write({CByte(3), CByte(0), CByte(0)})
+        End Using
+
+        Dim oLoadSave As INSLoadSave = New CLSCSI
+        Assert.True(oLoadSave.ValidPath(sDir))
+        Dim adDate() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single
+        Assert.Equal(1, oLoadSave.LoadData("TEST", "US", "", enuSymbolType.enuSymbolTypeStock, sDir, enuProfileMode.enuRT, 0, Now, enuPeriodicity.enuPeriodDaily, 1,
+                                           adDate, afO, afH, afL, afC, afV, afOI, Nothing, Nothing))
+        Assert.Equal({10.75F}, afC)
+    End Sub
+
+    ''' <summary>
     ''' A bar saved with bAppend after the last bar of a MetaStock file lands right behind it, and
     ''' the header counts it: the file then reads back as the three bars, no blank one between.
     ''' </summary>
