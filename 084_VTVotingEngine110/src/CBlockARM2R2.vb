@@ -536,9 +536,8 @@ Imports VelnoMex.CStrategyBlockUtils
         Try
 
             ' The end record is start plus count minus one, so a start of 100 and a count of
-            ' 50 give 149. The values are converted to Short, so records beyond 32767 raise an
-            ' OverflowException here.
-            Dim nEndRec As Short = CShort(CShort(lStartRec) + CShort(lNumRec) - 1)
+            ' 50 give 149.
+            Dim nEndRec As Integer = lStartRec + lNumRec - 1
             Dim oPeriod As New CPeriod(nPeriodicity, nCompression)
 
             DoAnalyze(CType(oDP, COTDPBase), oPeriod, lStartRec, nEndRec, bOptimize, oSymbol, oSignals, Nothing, -1, tSettings.dBTEndDate)
@@ -916,6 +915,7 @@ Imports VelnoMex.CStrategyBlockUtils
         Dim pivol As CARM2KB.ARM2_PivotPoint = Nothing
         Dim sbVotedSig As enuSigSign
         Dim sbSysSigThresh As enuSigSign
+        Dim oBestOutput As CARM2KB.ARM2_KBOutput = Nothing
 
         kboutput = New CARM2KB.ARM2_KBOutput
         sbVotedSig = modSignals.SigSign(nVotedSig)
@@ -954,9 +954,7 @@ Imports VelnoMex.CStrategyBlockUtils
                     nPeriod = afParam(0)
                 End If
                 kbkey = oARM2KB.CalcKey(nToday, dToday, nPeriod, afOpen, afClose, afHigh, afLow, afVolume, pivol)
-                ' fBest can only be above zero after the loop has already exited, so leaving
-                ' here never drops a score that was already found. The day simply records
-                ' nothing.
+                ' A missing key ends the day early, and the day records nothing.
                 If kbkey Is Nothing Then
                     Exit Sub
                 End If
@@ -972,19 +970,18 @@ Imports VelnoMex.CStrategyBlockUtils
                         ' give about 33.3. A record with no hits is skipped, so the division
                         ' never sees zero.
                         fConf = CSng((kboutput.nGHits / (kboutput.nGHits + kboutput.nLHits)) * 100)
-                        ' fBest starts at 0, so the first system whose ratio is above zero
-                        ' wins and the loop ends. Later systems that agree with the vote are
-                        ' not compared, so the order of the tracks decides which one scores
-                        ' the day.
+                        ' Every system that agrees with the vote is compared, and the one with
+                        ' the highest ratio scores the day; the probe shows its record.
                         If fConf > fBest Then
                             fBest = fConf
                             sTemp = kboutput.skbInfo
-                            Exit For
+                            oBestOutput = kboutput
                         End If
                     End If
                 End If
             End If
         Next
+        If oBestOutput IsNot Nothing Then kboutput = oBestOutput
 
         ' A day is kept only if some system scored above zero. Outside optimization the score
         ' must also reach ADVISORCUTOFF. For example, 70 is always kept, while 50 is kept only

@@ -681,6 +681,7 @@ Implements IDisposable, ISerializable
     Dim eVotedSignalSign As VelnoMex.modSignals.enuSigSign
     Dim oPivotPoints As CARM2KB.ARM2_PivotPoint = Nothing
     Dim pdOptParam() As Single
+    Dim oBestOutput As CARM2KB.ARM2_KBOutput = Nothing
 
     nOptHitRatio = 0
     nHitRatio = 0
@@ -722,12 +723,11 @@ Implements IDisposable, ISerializable
 
         'CALCKEY()
         arm2input = oARM2KB.CalcKey(nToday, dToday, nOptParam, afOpen, afClose, afHigh, afLow, afVolume, oPivotPoints)
-        ' A missing key ends the day early. Nothing has been scored yet at this point, so the day
-        ' is not recorded.
+        ' A missing key ends the day early, and the day is not recorded.
         If arm2input Is Nothing Then Exit Sub
 
-        ' The prediction always uses the TERM_2 horizon. kboutput is ByRef, so it keeps the last
-        ' predictor result for the probe.
+        ' The prediction always uses the TERM_2 horizon. kboutput is ByRef, so it keeps the best
+        ' system's predictor result for the probe, or else the last one.
         kboutput = moLastNetwork.MICROPREDITOR(asSystem(lSys), cSignal, ZenveLor.enuTerm.enuTermMedium, arm2input)
 
         If kboutput Is Nothing Then
@@ -741,14 +741,13 @@ Implements IDisposable, ISerializable
             If nHitRatio > nOptHitRatio Then
               nOptHitRatio = nHitRatio
               skbInfo = kboutput.skbInfo
-              ' Because nOptHitRatio starts at 0, the first agreeing system with any gain ends the
-              ' loop, and systems after it are not scored for this day.
-              Exit For
+              oBestOutput = kboutput
             End If
           End If
         End If
       End If
     Next lSys
+    If Not oBestOutput Is Nothing Then kboutput = oBestOutput
 
     'Record results so far ---------------------------------------
     If (nOptHitRatio > 0 And bOptimize) Or (nOptHitRatio >= ADVISORCUTOFF) Then

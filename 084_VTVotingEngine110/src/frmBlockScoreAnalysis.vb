@@ -962,11 +962,11 @@ Friend Class frmBlockScoreAnalysis
                             ' Columns and statistics tables are shifted only while more than one
                             ' network input remains.
                             If nInputIndex > 1 Then
-                                If bGridTable Then
-                                    ' GetInputIndex reads matInputs as it stood before removal;
-                                    ' matInputs is rebuilt only in InitStats.
-                                    nGridIndex = GetInputIndex(matInputs, nRemovedInput, mbShowLong) - 1
-                                End If
+                                ' GetInputIndex reads matInputs as it stood before removal;
+                                ' matInputs is rebuilt only in InitStats. The i inputs removed
+                                ' before this one stood lower (the list is ascending), so its
+                                ' column has moved down by i.
+                                nGridIndex = GetInputIndex(matInputs, nRemovedInput, mbShowLong) - 1 - i
 
                                 If bDataTable Then
                                     ' Each later column is shifted left by one, then the last is

@@ -1152,19 +1152,19 @@ Public Module modAIUtils
 		nNumParam = oSystem.NumParameters
 		ReDim asParams(0 To nNumParam - 1), afParamValues(0 To nNumParam - 1)
 		For p = 0 To nNumParam - 1
+			asParams(p) = oSystem.ParameterName(p)
 			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypePlot And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypeString Then
-				asParams(p) = oSystem.ParameterName(p)
 				afParamValues(p) = oSystem.ParameterFixedValue(p)
 			End If
 		Next
 
+		' Every parameter gets a row, the skipped types with 0, as InitInputs reads the rows by
+		' position.
 		For p = 0 To nNumParam - 1
-			If Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypePlot And Not oSystem.ParameterType(p) = ZenveLor.enuParamType.enuParamTypeString Then
-				sSQL = "INSERT INTO [" & sUniqueID & "_SystemParams] ([Number], [Parameter], [ParameterName], [Value])" & _
-				" VALUES (" & CStr(nNumber) & ", " & CStr(p) & ", '" & VelnoMex.modDBUtils.SQLFixup(asParams(p)) & "', " _
-				& VelnoMex.modDBUtils.NumericToUS(afParamValues(p)) & ")"
-				oConnection.ExecuteNonQuery(sSQL)
-			End If
+			sSQL = "INSERT INTO [" & sUniqueID & "_SystemParams] ([Number], [Parameter], [ParameterName], [Value])" & _
+			" VALUES (" & CStr(nNumber) & ", " & CStr(p) & ", '" & VelnoMex.modDBUtils.SQLFixup(asParams(p)) & "', " _
+			& VelnoMex.modDBUtils.NumericToUS(afParamValues(p)) & ")"
+			oConnection.ExecuteNonQuery(sSQL)
 		Next
 	End Sub
 

@@ -50,6 +50,31 @@ Public Class BlockTests
     End Sub
 
     ''' <summary>
+    ''' The ARM2R2 filter block on a made daily series of 40,000 bars (longer than 32767, as
+    ''' intraday data often is), voted long on its last bar: the analysis of the whole series runs
+    ''' on to the block's own checks (here its licence, which nobody holds) and logs no error.
+    ''' </summary>
+    <Fact>
+    Public Sub ARM2R2AnalyzesASeriesOfMoreThan32767Bars()
+        NewFolder()
+        Dim oLib As New CVotingEngineLib
+        oLib.InitError(msDir, "VotingEngine.log")
+        oLib.Initialize()
+        Dim aafBars(39999)() As Single
+        For i As Integer = 0 To 39999
+            aafBars(i) = New Single() {100, 101, 99, 100}
+        Next
+        Dim oDP As New CMadeSymbol(aafBars)
+        Dim oSignals As CVotingSignalsBase = New CVotingSignals("ARM2R2", True, False, False, 0)
+        oSignals.SetVoteLine(enuPeriodicity.enuPeriodDaily, 1, oDP.NumRec, 1, {enuSignals.enuSignalsLong}, {oDP.NumRec - 1})
+        Dim tSettings As New TypeAnalyzeSettings
+        tSettings.dBTEndDate = oDP.Date(oDP.NumRec - 1)
+        Call New CBlockARM2R2().Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals, Nothing, Nothing)
+
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
+    ''' <summary>
     ''' The Orders block "Orders" with the market-range entry, as the editor saves it: a left click
     ''' on its vote in the chart opens its assistant, which lists the entry parameters (Bars and
     ''' Time Limit, here at their defaults) and then its stops' parameters.

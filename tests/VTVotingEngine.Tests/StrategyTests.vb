@@ -268,6 +268,34 @@ Public Class StrategyTests
         Assert.Equal(1 - Math.Log(Math.Sqrt(2)) / Math.Log(20), fExponent, 4)
     End Sub
 
+    ''' <summary>
+    ''' A scoring block "Score" with one input on the made system MadeSys (Periods, a string
+    ''' Reference Symbol, Length) whose parameter rows are missing: the block's check of its inputs
+    ''' (modAIUtils.UpdateMeasurements, as CBlockScoring loads its settings) writes back a row for
+    ''' each of the three parameters, as InitInputs reads them by position.
+    ''' </summary>
+    <Fact>
+    Public Sub InputParametersAreWrittenBackOneRowEach()
+        NewFolder()
+        Dim oLib As New CVotingEngineLib
+        oLib.InitError(msDir, "VotingEngine.log")
+        oLib.Initialize()
+        modSDK.InitializeSystems(msDir, New SortedList)
+        modSDK.InitializeSystemsByDllPath(GetType(CMadeSystem).Assembly.Location, Nothing, False)
+        Dim sStrategy As String = Path.Combine(msDir, "Strategies", "Score.ots")
+        modUtility.goDBEngine().CreateDatabase(sStrategy, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Using oConn As New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=" & sStrategy)
+            oConn.Open()
+            oConn.ExecuteNonQuery("CREATE TABLE [Score_NNInputs] ([Number] INT NOT NULL, [Measurement] TEXT(255) NOT NULL)")
+            oConn.ExecuteNonQuery("CREATE TABLE [Score_SystemParams] ([Number] INT NOT NULL, [Parameter] INT NOT NULL, [ParameterName] TEXT(255) NOT NULL, [Value] SINGLE NOT NULL)")
+            oConn.ExecuteNonQuery("INSERT INTO [Score_NNInputs] VALUES (1, 'MadeSys')")
+            Assert.True(modAIUtils.UpdateMeasurements(oConn, "Score", modAITypes.enuAIType.enuNeuralNetwork, False), ErrorLog())
+            Dim dtParams As DataTable = oConn.GetDataTable("SELECT [Parameter] FROM [Score_SystemParams] WHERE [Number] = 1 ORDER BY [Parameter]", "Params")
+            Assert.Equal("0 1 2", String.Join(" ", dtParams.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))))
+        End Using
+        Assert.DoesNotContain("Error", ErrorLog())
+    End Sub
+
     ''' <summary>The made symbol as the Orders block reads it: one symbol, not a pair.</summary>
     Private Class COrdersSymbol
         Inherits CMadeSymbol
