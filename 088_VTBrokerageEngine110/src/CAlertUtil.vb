@@ -232,7 +232,7 @@ Friend Class CAlertUtil
         Dim oAlert As IAlert
         Dim i As Integer
         For i = colAlerts.Count - 1 To 0 Step -1
-            oAlert = colAlerts(i)
+            oAlert = colAlerts.Item(i)
             With oAlert
                 If StrComp(.Symbol, sSymbol, vbTextCompare) = 0 Then
                     If .Status = enuAlertStatus.Alert_Active Then

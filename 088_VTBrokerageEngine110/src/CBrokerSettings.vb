@@ -360,6 +360,7 @@ Public Class CBrokerSettings
     Private Sub SaveBrokers(ByVal dtBrokers As DataTable)
         Dim sSql As String
         Dim oDB As New CADOConnection
+        Dim oTransaction As OleDb.OleDbTransaction
 
         If moBrokerageDB Is Nothing Then Return
 
@@ -367,14 +368,22 @@ Public Class CBrokerSettings
         ' closed here.
         oDB.Open(moBrokerageDB.Connection.ConnectionString)
 
-        'Replace all stored brokers with the edited ones
-        sSql = "Delete From [" & BROKERS_TABLE & "]"
-        ' The delete must run before the update, or the new rows would collide with existing
-        ' primary keys on [Name].
-        oDB.ExecuteNonQuery(sSql)
+        'Replace all stored brokers with the edited ones, in one transaction
+        oTransaction = oDB.Connection.BeginTransaction()
+        Try
+            sSql = "Delete From [" & BROKERS_TABLE & "]"
+            ' The delete must run before the update, or the new rows would collide with existing
+            ' primary keys on [Name].
+            oDB.ExecuteNonQuery(sSql, oTransaction)
 
-        sSql = "Select * From [" & BROKERS_TABLE & "]"
-        oDB.Update(CopyAdd(dtBrokers), sSql)
+            sSql = "Select * From [" & BROKERS_TABLE & "]"
+            oDB.Update(CopyAdd(dtBrokers), sSql, oTransaction)
+            oTransaction.Commit()
+        Catch
+            ' A failed update undoes the delete too, so the stored brokers stay as they were.
+            oTransaction.Rollback()
+            Throw
+        End Try
 
         oDB.Close()
         oDB.Dispose()

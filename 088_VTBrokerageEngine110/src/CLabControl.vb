@@ -192,7 +192,7 @@ Friend Partial Class CLabControl
 
         moOTUtility.GetCurrentSignalsAndPatterns(atSignalSymbols, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, False)
 
-        If atSignalSymbols Is Nothing = False Then nSignalSymbols = atSignalSymbols.Count - 1
+        If atSignalSymbols Is Nothing = False Then nSignalSymbols = atSignalSymbols.Count
 
         For nA = 0 To nSignalSymbols - 1
             ' Every reference taken from the analyze server is handed back with FreeReference in

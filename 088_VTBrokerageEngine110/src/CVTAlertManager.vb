@@ -1062,6 +1062,8 @@ Partial Public Class CVTAlertManager : Implements IAlertManager, INSAnalyzeNotif
         tSymbolInfo.sCountry = sCountry
         tSymbolInfo.sExchange = sExchange
         tSymbolInfo.nSymbolType = nSymbolType
+        ' The symbol's group, which the group pattern alerts are matched against.
+        If oD IsNot Nothing Then tSymbolInfo.sGroup = oD.Group
         ProcessAlertsForPatterns(oD, tSymbolInfo, atPatternInfo, nPeriodicity, nCompression)
 
     End Sub

@@ -583,7 +583,7 @@ Partial Friend Module modDBUpdates
       ' delete.
       sKey = sBrokerage & ";" & sSymbol & ";" & sCountry & ";" & sExchange & ";" & CStr(nSymbolType) & ";" & CStr(nPeriodicity) & ";" & CStr(nCompression) & ";" & sAccount
       If Not colAddedPlans.Contains(sKey) Then
-        ' This removes rows that match the first seven columns but have a different StartDate.
+        ' This removes rows that match the key's eight columns but have a different StartDate.
         ' Rows sharing this StartDate remain.
         sSQL = "Delete From [TradePlans] Where [Brokerage] = '" & SQLFixup(sBrokerage) & "' AND " & _
                "      [Symbol] = '" & SQLFixup(sSymbol) & "' AND " & _
@@ -592,6 +592,7 @@ Partial Friend Module modDBUpdates
                "      [SymbolType] = " & CStr(nSymbolType) & " AND " & _
                "      [Periodicity] = " & CStr(nPeriodicity) & " AND " & _
                "      [Compression] = " & CStr(nCompression) & " AND " & _
+               "      [AccountName] = '" & SQLFixup(sAccount) & "' AND " & _
                "      [StartDate] <> #" & DateFormatToUS(dStartDate) & "#"
         oDatabase.Execute(sSQL)
         colAddedPlans.Add(sKey)

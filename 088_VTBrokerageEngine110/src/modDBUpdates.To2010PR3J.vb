@@ -675,6 +675,13 @@ Partial Module modDBUpdates
         While oRS.EOF = False
 
             oBin = CDBUtils.ReadBinaryData(oRS.Fields("PositionData"))
+            ' A row without position data holds no position (the position loader skips it) and
+            ' gets no ID, which the new primary key needs, so it is removed.
+            If oBin Is Nothing Then
+                oRS.Delete()
+                oRS.MoveNext()
+                Continue While
+            End If
             oPosition = PositionFromBinary2010PR3J(oBin)
             oBin.Close()
             oBin = Nothing

@@ -228,6 +228,11 @@ Partial Module modDBUpdates
             ' The reader is closed before anything is written, so the field is not still being
             ' read while it is rewritten.
             oReader = CDBUtils.ReadBinaryData(oRecordset.Fields("OrderData"))
+            ' A row without order data holds no order to convert and is left as it is.
+            If oReader Is Nothing Then
+                oRecordset.MoveNext()
+                Continue Do
+            End If
             oOrder = OrderFromBinary2010PR3J(oReader, oAccount)
             oReader.Close()
             oReader = Nothing
@@ -288,6 +293,11 @@ Partial Module modDBUpdates
         Do While oRecordset.EOF = False
 
             oReader = CDBUtils.ReadBinaryData(oRecordset.Fields("OrderData"))
+            ' A row without order data holds no order to convert and is left as it is.
+            If oReader Is Nothing Then
+                oRecordset.MoveNext()
+                Continue Do
+            End If
             oOrder = OrderFromBinary2010PR3J(oReader, oAccount)
             oReader.Close()
             oReader = Nothing

@@ -98,4 +98,34 @@ Public Class AlertTests
         Assert.Equal("", ErrorLog())
     End Sub
 
+    ''' <summary>A pattern alert on a group fires for a pattern found on a symbol of that group.</summary>
+    <Fact>
+    Public Sub AGroupPatternAlertFiresForAPatternOfASymbolInTheGroup()
+        NewBrokerageDB()
+        modUtilityMain.goOTProcessCallback = MadeObject(Of IOTProcessCallback).Make("GetPatternPower", enuPatternPower.enuPatternPower1)
+        Dim oRTData As IOTRTData = MadeObject(Of IOTRTData).Make("Symbol", "AAPL", "Country", "US", "Exchange", "NYSE", "SymbolType", enuSymbolType.enuSymbolTypeStock, "Group", "Tech")
+        Dim oAlerts As CVTAlertManager = CType(Activator.CreateInstance(GetType(CVTAlertManager), BindingFlags.Instance Or BindingFlags.NonPublic, Nothing,
+            New Object() {MadeObject(Of IDataManager).Make("ContainsDataObject", True, "GetDataObject", oRTData), MadeObject(Of IAnalyzeManager).Make(),
+                          New CMadeMarket().Utility(enuMode.REAL_MODE)}, Nothing), CVTAlertManager)
+        oAlerts.UserInterface = MadeObject(Of IVTUserInterface).Make("PatternPower", enuPatternPower.enuPatternPower1)
+        ' A daily alert on the group Tech for the pattern HM.
+        Dim oAlert As New CVTAlert(oAlerts) With {.AlertID = 1, .Symbol = "Tech", .RTField = IAlertManager.enuAlertType.ALERT_NewPatternByGroup, .GTC = True,
+                                                  .Periodicity = enuPeriodicity.enuPeriodDaily, .Compression = 1, .AlertPatterns = {"HM"}}
+        ' Kept as the manager keeps a loaded alert (its list and the last ID given).
+        CType(GetType(CVTAlertManager).GetField("mcolAlerts", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oAlerts), CNSCollection).Add(1, oAlert)
+        GetType(CVTAlertManager).GetField("mnAlertID", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(oAlerts, 1)
+
+        ' HM found today on AAPL, of the group Tech.
+        Dim atPatterns(5) As TypePatternInfo
+        atPatterns(1).sShortName = "HM" : atPatterns(1).nDirection = enuPatternDirection.enuLongCurrent
+        atPatterns(1).nStrength = enuPatternPower.enuPatternPower3 : atPatterns(1).dDate = Date.Today
+        CType(oAlerts, INSAnalyzeNotify).NotifyPattern("AAPL", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1, "", atPatterns)
+        ' The group alert stays active and the hit is kept as a fired alert of AAPL.
+        Assert.Equal(IAlertManager.enuAlertStatus.Alert_Active, oAlert.Status)
+        Dim oHit As CVTAlert = oAlerts.GetAlert(2)
+        Assert.NotNull(oHit)
+        Assert.True(oHit.Fired)
+        Assert.Equal("AAPL", oHit.Symbol)
+    End Sub
+
 End Class

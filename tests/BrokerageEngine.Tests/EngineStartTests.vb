@@ -65,6 +65,60 @@ Public Class EngineStartTests
         Assert.True(oData.ContainsDataObject("BOLT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
     End Sub
 
+    ''' <summary>Runs one step of the brokerage database's updates (modDBUpdates' UpdateTo...) on oDB.</summary>
+    Private Shared Sub RunUpdate(ByVal sStep As String, ByVal oDB As DAO.Database)
+        GetType(CBrokerManager).Assembly.GetType("VTBrokerageEngine110.modDBUpdates").GetMethod(sStep, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {oDB, ""})
+    End Sub
+
+    ''' <summary>The 2007 PR4H update keeps the newest active plan of each account: two accounts' plans on one symbol and setup both stay.</summary>
+    <Fact>
+    Public Sub TheUpdateTo2007PR4HKeepsTheActivePlansOfEachAccount()
+        NewBrokerageDB().Close()
+        Dim oDB As DAO.Database = New DAO.DBEngine().CreateDatabase(IO.Path.Combine(msDir, "Old.otd"), DAO.LanguageConstants.dbLangGeneral)
+        oDB.Execute("CREATE TABLE [Version] ([Number] TEXT(50))")
+        oDB.Execute("INSERT INTO [Version] ([Number]) VALUES ('2007 PR4F')")
+        oDB.Execute("CREATE TABLE [TradePlans] ([Brokerage] TEXT(50), [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [SymbolType] INT, " &
+                    "[Periodicity] INT, [Compression] INT, [AccountName] TEXT(50), [StartDate] DATETIME, [Active] BIT)")
+        oDB.Execute("INSERT INTO [TradePlans] VALUES ('Paper', 'AAPL', 'US', 'NYSE', 1, 2, 1, 'Main', #1/5/2007#, True)")
+        oDB.Execute("INSERT INTO [TradePlans] VALUES ('Paper', 'AAPL', 'US', 'NYSE', 1, 2, 1, 'Second', #1/9/2007#, True)")
+
+        RunUpdate("UpdateTo2007PR4H", oDB)
+        Dim oRS As DAO.Recordset = oDB.OpenRecordset("Select [AccountName] From [TradePlans] Order By [AccountName]")
+        Dim asAccounts As New List(Of String)
+        Do Until oRS.EOF
+            asAccounts.Add(CStr(oRS.Fields("AccountName").Value))
+            oRS.MoveNext()
+        Loop
+        oRS.Close()
+        oDB.Close()
+        Assert.Equal({"Main", "Second"}, asAccounts.ToArray())
+    End Sub
+
+    ''' <summary>The 2010 PR3J update runs to its end over an open position row that holds no position data.</summary>
+    <Fact>
+    Public Sub TheUpdateTo2010PR3JCompletesOverAPositionWithoutData()
+        NewBrokerageDB().Close()
+        goProcess = MadeObject(Of IOTProcessStatus).Make()
+        Dim oDB As DAO.Database = New DAO.DBEngine().CreateDatabase(IO.Path.Combine(msDir, "Old.otd"), DAO.LanguageConstants.dbLangGeneral)
+        oDB.Execute("CREATE TABLE [Version] ([Number] TEXT(50))")
+        oDB.Execute("INSERT INTO [Version] ([Number]) VALUES ('2010 PR3H')")
+        Const sColumns As String = "[Brokerage] TEXT(50), [AccountName] TEXT(50), [Symbol] TEXT(50), [Country] TEXT(50), [Exchange] TEXT(50), [SymbolType] INT, [Periodicity] INT, [Compression] INT, "
+        For Each sTable As String In {"OpenPositions", "HistoricalPositions"}
+            oDB.Execute("CREATE TABLE [" & sTable & "] (" & sColumns & "[EntryDate] DATETIME, [PositionData] LONGBINARY)")
+        Next
+        For Each sTable As String In {"OpenOrders", "HistoricalOrders"}
+            oDB.Execute("CREATE TABLE [" & sTable & "] (" & sColumns & "[OrderNumber] TEXT(50), [Date] DATETIME, [Event] INT, [OrderData] LONGBINARY)")
+        Next
+        For Each sTable As String In {"OpenConfirmations", "HistoricalConfirmations"}
+            oDB.Execute("CREATE TABLE [" & sTable & "] ([OrderData] LONGBINARY)")
+        Next
+        oDB.Execute("INSERT INTO [OpenPositions] ([Brokerage], [AccountName], [Symbol]) VALUES ('Paper', 'Main', 'AAPL')")
+
+        RunUpdate("UpdateTo2010PR3J", oDB)
+        Assert.Equal("2010 PR3J", CStr(oDB.OpenRecordset("Select [Number] From [Version]").Fields("Number").Value))
+        oDB.Close()
+    End Sub
+
     ''' <summary>At the end, as at the start, the engine removes the trade plans' script folder (what compiling a block's rules left).</summary>
     <Fact>
     Public Sub TheEnginesEndClearsTheTradePlansScriptFolder()
