@@ -173,19 +173,19 @@ Partial Public Class frmDirectX
     Private Sub PopupFLMenu() Implements ZenveLor.IVTMDIMainUIPopup.PopupFLMenu
         ' Both operands are evaluated only when goWorld is set.
         Dim bIsEditable As Boolean = CBool(goWorld IsNot Nothing AndAlso goWorld.IsSymbolsListEditable())
-        mnuPopupAddSymbol.Enabled = True
-        mnuPopupAddGroup.Enabled = True
-        mnuPopupRenameGroup.Enabled = True
+        mnuPopupAddSymbol.Enabled = bIsEditable
+        mnuPopupAddGroup.Enabled = bIsEditable
+        mnuPopupRenameGroup.Enabled = bIsEditable
         ' The one item's caption follows the selection, showing "Remove Group" when a group is
         ' selected and "Remove Symbol" otherwise. Both captions pass through TL for translation.
         mnuRemoveGroupOrSymbol.Text = TIIf(goWorld.IsGroupSelected, TL("Remove Group"), TL("Remove Symbol"))
-        mnuRemoveGroupOrSymbol.Enabled = True
+        mnuRemoveGroupOrSymbol.Enabled = bIsEditable
         ' Creating a chart book and plotting all floating charts act on a whole group, so these
         ' two items are enabled only while a group is selected.
         mnuPopupFLCreateChartBook.Enabled = goWorld.IsGroupSelected()
         mnuPopupFLPlotAllFloating.Enabled = goWorld.IsGroupSelected()
-        ' Add, rename and remove are re-enabled every time before showing. Whatever state they
-        ' were left in by other code does not carry into this display.
+        ' Add, rename and remove follow the list's editability every time before showing. Whatever
+        ' state they were left in by other code does not carry into this display.
         mnuPopupFL.Show(MousePosition)
     End Sub
 
