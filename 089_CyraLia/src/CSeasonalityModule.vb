@@ -2030,17 +2030,16 @@ Partial Public Class CSeasonalityModule
       ReDim asRow(dtSeasonality.Columns.Count - 1)
       dDate = colData.Keys(lIndex)
       asRow(0) = MakeDisplayValue(nPeriod, dDate)
-      lColumnIndex = 1
       bHasData = False
       For Each sKey In colData.Values(lIndex).Keys
         If String.Compare(sKey, "Total", True) = 0 Then Continue For
+        ' Each key goes to the column InitSeasonality made for it, so the keys a segment lacks
+        ' leave their columns empty.
+        lColumnIndex = dtSeasonality.Columns.IndexOf(MakeDisplayColumn(nPeriod, sKey))
         If colData.Values(lIndex)(sKey).ContainsKey(dDate) Then
           asRow(lColumnIndex) = colData.Values(lIndex)(sKey)(dDate)
           bHasData = True
         End If
-        ' The column index advances for every key of this segment, present or not. Positions
-        ' therefore follow this segment's own key list.
-        lColumnIndex += 1
       Next sKey
       If colData.Values(lIndex)("Total").ContainsKey(dDate) Then
         asRow(dtSeasonality.Columns.Count - 1) = colData.Values(lIndex)("Total")(dDate)

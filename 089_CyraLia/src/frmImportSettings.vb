@@ -365,6 +365,9 @@ Public Class frmImportSettings
         ' Brokerage.otd maps to the same name. The target is overwritten without confirmation.
         sSourcePath = sPriorProductPath & CStr(IIf(bOldPortfolio, "\Portfoli\portfoli.otd", "\Brokerage\Brokerage.otd"))
         sDestinationPath = modAppUtils.AppPath & CStr(IIf(bOldPortfolio, "\Brokerage\portfoli.otd", "\Brokerage\Brokerage.otd"))
+        ' A prior install without a portfolio has nothing to import; the later steps still run.
+        If Not File.Exists(sSourcePath) Then Return True
+        Directory.CreateDirectory(modAppUtils.AppPath & "\Brokerage")
         System.IO.File.Copy(sSourcePath, sDestinationPath, True)
 
         If (bOldPortfolio) Then 'Also, copy over the VelmeVik.otd file for it has needed overwrites

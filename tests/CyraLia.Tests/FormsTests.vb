@@ -84,6 +84,19 @@ Public Class FormsTests
         Assert.Equal("", LoggedErrors())
     End Sub
 
+    ''' <summary>The chart options' templates box (a ComboBoxTree) keeps a colour set before it is shown, and its combo box takes it.</summary>
+    <Fact>
+    Public Sub TemplatesComboKeepsItsBackColor()
+        Dim oCombo As Control = CType(Activator.CreateInstance(GetType(CChartTemplateMgr).Assembly.GetType("CyraLia.Controls.ComboBoxTree"), True), Control)
+        oCombo.BackColor = Color.LightYellow
+        Using oForm As New Form
+            oForm.Controls.Add(oCombo)
+            oForm.Show()
+            Application.DoEvents()
+            Assert.Equal({Color.LightYellow, Color.LightYellow}, {oCombo.BackColor, oCombo.Controls(0).BackColor})
+        End Using
+    End Sub
+
     ''' <summary>Closing the program asks first; "don't ask again" is handed back.</summary>
     <Fact>
     Public Sub ConfirmCloseAnswersYesAndDontAskAgain()

@@ -365,9 +365,8 @@ Friend Class ComboBoxTree
     End Sub
 
     Protected Overrides Sub OnCreateControl()
-        ' When the control is created, both it and the combo box use the Window color, matching
-        ' the DefaultValue on BackColor.
-        MyBase.BackColor = System.Drawing.SystemColors.Window
+        ' When the control is created, the combo box takes the control's color: Window, the
+        ' DefaultValue on BackColor, unless the designer or code set another.
         ComboBox.BackColor = MyBase.BackColor
         MyBase.OnCreateControl()
     End Sub
