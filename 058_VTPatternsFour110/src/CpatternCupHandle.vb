@@ -349,8 +349,8 @@ NextFormBar:
                 Exit Sub
             End If
 
-            'get a list of all the patterns (this just gives dates and stuff....not actually values); the
-            'results, unlike FindAllPatterns' list, keep the form date that the plot starts from
+            'get the results of all the patterns: dates and measurements, not the plotted values; unlike
+            'FindAllPatterns' list, they keep the form date that the plot starts from
             atAllPatterns = FindPatterns(oDP:=oDP, oIndicatorLib:=oIndicatorLib, atResults:=Nothing, nStartRec:=0, nEndRec:=oDP.NumRec - 1)
 
             If atAllPatterns Is Nothing OrElse atAllPatterns.Length = 0 Then
@@ -362,7 +362,7 @@ NextFormBar:
 
                 tResult = atAllPatterns(nPatternCounter)
 
-                'values need to be retrieved on the fly here...they are not actually available through the list of all patterns
+                'plotted values need to be retrieved on the fly here...they are not actually available through the results
                 Call Me.PlotSpecificPattern(oDP, oIndicatorLib, oPlot, tResult, oDP.FindRecordByDate(tResult.dStartDate), oDP.FindRecordByDate(tResult.dEndDate))
 
                 ' Reset so no field from one pattern carries into the next call.
